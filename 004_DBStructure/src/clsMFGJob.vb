@@ -1,0 +1,633 @@
+Imports CentralHandlerLibrary
+Imports LANTAVIA.Interfaces
+Imports LANTAVIA.Enums
+Imports LANTAVIA.Entities
+
+Partial Public Class clsMFGJob
+    Implements AdvancedTextBox.iGetDetails
+
+    ''' <summary>
+    ''' Fields ending in 0 hold the values of the top-level job once it is inserted. Sub-job inserts
+    ''' on the same instance read them for run number, job number prefix, run reference and chassis,
+    ''' so sub-jobs must go through the instance that inserted their top job.
+    ''' </summary>
+    Private _lParentJobID0 As Long
+    Private _sParentJobNumber0 As String
+    Private _sRunReference0 As String
+    Private _lChassisID0 As Long
+    Private _lRunNumber0 As Long
+    Private _lParentJobID As Long
+    Private _dStartDate0 As Date
+    Private _dEndDate0 As Date
+    Private _lProductID As Long
+    Private _bCreateAllLevels As Boolean
+    Private _chlHandler As CentralHandlerLibrary.Handler
+
+    Private _dbcConnector As LANTAVIA.Interfaces.IDatabaseInterface
+    Private _typConnection As LANTAVIA.Interfaces.IConnectionVars
+
+
+    Public Function InsertMFG_Job(ByVal typMFG_Job As cls_MFG_Job, ByVal bAllowNegativeStock As Boolean, ByVal typConnection As IConnectionVars, Optional ByVal bWithinTxn As Boolean = False, Optional ByVal dtsVarAllocate As DataSet = Nothing,
+                                  Optional ByVal dtvParts As DataView = Nothing, Optional ByVal dtvCompleteJob As DataView = Nothing, Optional ByVal bIsComplete As Boolean = False,
+                                  Optional ByVal iLevel As Integer = 0, Optional ByVal bUpdateCommittedStock As Boolean = True) As Boolean
+        Dim bOK As Boolean = False
+        Try
+
+            Dim sSQL As String = ""
+            Dim dtsGeneric As DataSet
+            Dim sJobNumber As String = ""
+            Dim JobStatus As Long = typMFG_Job.StatusID
+            Dim lCompletedStatusID As Long = clsParamVar.GetID(_typConnection, "MFG_JOB_STATUS", 6, ReturnTypes.ID, False)
+            Dim lForecastStatusID As Long = clsParamVar.GetID(_typConnection, "MFG_JOB_STATUS", 6, ReturnTypes.ID, False)
+            Dim clsRunNo As clsDefaultValueVar = New clsDefaultValueVar(typConnection, "MFG_JOB")
+
+            If bWithinTxn = False Then
+                bOK = typConnection.dbcConnector.BeginTransaction
+                If bOK = False Then
+                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                    Return False
+                End If
+            End If
+            Try
+                ' This only applies when the MFG_JOB RUN_NO_BY_PRODUCT setting equals the Yes
+                ' value. Any failure in this block is swallowed and leaves RunNumber as supplied.
+                If CLng(Val(clsRunNo.GetValue("RUN_NO_BY_PRODUCT", EnumReturnValue.Value))) = clsYesNoVar.GetValue(typConnection, YesNoType.YES, ReturnTypes.Value) Then
+                    If iLevel <= 0 Then
+                        sSQL = GetSQL_LargestRunNo(typMFG_Job.ProductID, typMFG_Job.RunNumber)
+                        dtsGeneric = typConnection.dbcConnector.GetDataSet(sSQL)
+                        If typConnection.dbcConnector.DatasetIsEmpty(dtsGeneric) <> TrueFalseErrorType.False Then
+                            '-- no value for RunNumber in this MFG_job table, so leave RunNumber as default Param value.
+                        Else
+                            '-- there are other Jobs for this BOM, so increment the RunNumber by 1.
+                            typMFG_Job.RunNumber = CInt(dtsGeneric.Tables(0).Rows(0)("RunNumber").ToString)
+                        End If
+                    Else
+                        '-- for sub-jobs, use parent's RunNumber.
+                        typMFG_Job.RunNumber = _lRunNumber0
+                    End If
+
+                End If
+            Catch ex As Exception
+            End Try
+
+            Try
+                If iLevel <= 0 Then
+                    sJobNumber = typMFG_Job.JobNumber
+                    ' This is a string comparison against a single space. An empty value or " "
+                    ' counts as blank, and so does anything sorting at or below a space.
+                    If sJobNumber > " " Then
+                        sSQL = "SELECT JobNumber FROM MFG_Job WHERE JobNumber = '" & Replace(sJobNumber, "'", "''") & "'"
+                        dtsGeneric = typConnection.dbcConnector.GetDataSet(sSQL)
+                        If typConnection.dbcConnector.DatasetIsEmpty(dtsGeneric) <> TrueFalseErrorType.False Then
+                            '-- no value for JobNumber in this MFG_job table, so Generate a value,
+                        Else
+                            '-- blank JobNumber as this Job already has a Nr.
+                            sJobNumber = " "
+                        End If
+                    End If
+
+                    If sJobNumber <= " " Then
+                        ' The job number comes from a cloned connection with its own transaction,
+                        ' committed straight away. A later rollback of the job transaction does
+                        ' not undo the number generation.
+                        Dim typSeparateConnection As IConnectionVars = clsCommonFunctions.CloneConnection(typConnection)
+                        typSeparateConnection.dbcConnector.BeginTransaction()
+                        sJobNumber = clsCommonNumber.GenerateCommonNumber(typSeparateConnection)
+                        typSeparateConnection.dbcConnector.CommitTransaction()
+                        CType(typSeparateConnection, IDisposable).Dispose()
+                    End If
+                Else
+
+                    ' The sub-job number is the parent number plus "-" and the level, for example
+                    ' parent "J100" at level 2 gives "J100-2". A row returned by the MFG_JOB_SUB
+                    ' query replaces it.
+                    sJobNumber = _sParentJobNumber0 & "-" & Format(iLevel, "#0")
+                    sSQL = clsCommonFunctions.GenerateNumber(typConnection, "MFG_JOB_SUB", sJobNumber, "", False, "", 0, False)
+                    dtsGeneric = typConnection.dbcConnector.GetDataSet(sSQL)
+                    If typConnection.dbcConnector.DatasetIsEmpty(dtsGeneric) <> TrueFalseErrorType.False Then
+                        '-- no value for JobNumber in this MFG_job table, so Generate a value based on Param Var,
+                    Else
+                        sJobNumber = dtsGeneric.Tables(0).Rows(0).Item(0).ToString()
+                    End If
+                End If
+            Catch ex As Exception
+                ' The insert still goes ahead with whatever sJobNumber holds at this point.
+                clsCommonFunctions.DebugWriteline("--clsMFGJob(275) ***ERR getting JobNumber: " & sJobNumber & " Level:" & iLevel & " JobID:" & typMFG_Job.ID)
+            End Try
+
+            Try
+                ' The chassis is linked before the insert so that ChassisID can take _lChassisID0.
+                ' The parent fields are set first, ahead of the call.
+                If iLevel <= 0 And typMFG_Job._NewChassisNo > " " Then
+                    '-- LINK ChassisNumber
+                    _sParentJobNumber0 = typMFG_Job.JobNumber
+                    _sRunReference0 = typMFG_Job.RunReference
+                    _lProductID = typMFG_Job.ProductID
+                    bOK = LinkToChassis(0, 0, 0, typMFG_Job._NewChassisNo, True, typConnection)
+                    typMFG_Job.ChassisID = _lChassisID0
+                End If
+            Catch ex As Exception
+            End Try
+
+            typMFG_Job.JobNumber = sJobNumber
+
+            sSQL = GetSQL_Insert_MFG_Job(typMFG_Job)
+            bOK = typConnection.dbcConnector.ExecTransaction(sSQL)
+            ' A successful insert with a NULL identity is treated as a failure, because the ID is
+            ' needed for the parent and chassis links below.
+            If bOK And IsDBNull(typConnection.dbcConnector.Identity()) Then
+                typConnection.chlHandler.LogError(System.Reflection.MethodBase.GetCurrentMethod.Name, "***sql Insert MFG Job OK, but NULL ID returned***")
+                bOK = False
+            End If
+            If bOK Then
+                typMFG_Job.ID = typConnection.dbcConnector.Identity
+                If iLevel <= 0 Then
+                    _lParentJobID0 = typMFG_Job.ID
+                    _sParentJobNumber0 = typMFG_Job.JobNumber
+                    _lRunNumber0 = typMFG_Job.RunNumber
+                    _sRunReference0 = typMFG_Job.RunReference
+                    _lChassisID0 = typMFG_Job.ChassisID
+                    _dStartDate0 = typMFG_Job.ScheduledStartDate
+                    _dEndDate0 = typMFG_Job.ScheduledStartDate
+                    _bCreateAllLevels = typMFG_Job._CreateAllLevels
+                    ' A top-level job is its own parent and topmost job. Sub-jobs later get
+                    ' TopMostJobID from _lParentJobID0.
+                    typMFG_Job.ParentJobID = typMFG_Job.ID
+                    typMFG_Job.TopMostJobID = typMFG_Job.ID
+                    sSQL = "UPDATE MFG_JOB set ParentJobID = ID, TopMostJobID = ID WHERE ID = " & typMFG_Job.ID
+                    bOK = typConnection.dbcConnector.ExecTransaction(sSQL)
+
+                    If bOK Then bOK = LinkToChassis(typMFG_Job.ID, typMFG_Job._PreviousChassisID, typMFG_Job.ChassisID, " ", True, typConnection)
+
+                End If
+            End If
+
+            If bOK Then
+                bOK = SaveJobData(typMFG_Job, bAllowNegativeStock, dtsVarAllocate, dtvParts, dtvCompleteJob, bIsComplete, bUpdateCommittedStock)
+            End If
+            ' Only a level-0 call builds sub-jobs. GetSubJobs returns the full tree from the root,
+            ' and each sub-job is inserted at its own level, where this branch is skipped.
+            If bOK And typMFG_Job._CreateSubJob And iLevel = 0 Then
+                bOK = CreateSubJobs(typMFG_Job, bAllowNegativeStock, typConnection, bWithinTxn, dtsVarAllocate, dtvParts, dtvCompleteJob, bIsComplete, iLevel, bUpdateCommittedStock)
+            End If
+
+
+            ' The commit or rollback happens only when this call opened the transaction. Sub-jobs
+            ' are inserted with bWithinTxn True, so a whole job tree is committed or rolled back
+            ' together.
+            If bWithinTxn = False Then
+                If bOK Then bOK = typConnection.dbcConnector.CommitTransaction()
+                If bOK = False Then
+                    typConnection.dbcConnector.RollbackTransaction()
+                    If typConnection.dbcConnector.GetErrorException IsNot Nothing Then
+                        typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                    End If
+                End If
+            End If
+
+            ' This runs after the commit, only for a top-level job whose status differs from the
+            ' status read for lForecastStatusID.
+            If bOK And iLevel <= 0 And typMFG_Job.StatusID <> lForecastStatusID Then
+                MatchReplacements(_lParentJobID0, bWithinTxn)
+            End If
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return bOK
+    End Function
+
+    '----------------------------------------------------------
+
+    Public Function CreateSubJobs(ByVal typMFG_Job As cls_MFG_Job, ByVal bAllowNegativeStock As Boolean, ByVal typConnection As IConnectionVars, Optional ByVal bWithinTxn As Boolean = False, Optional ByVal dtsVarAllocate As DataSet = Nothing,
+                                  Optional ByVal dtvParts As DataView = Nothing, Optional ByVal dtvCompleteJob As DataView = Nothing, Optional ByVal bIsComplete As Boolean = False,
+                                  Optional ByVal iLevel As Integer = 0, Optional ByVal bUpdateCommittedStock As Boolean = True) As Boolean
+        Dim bOK As Boolean = True
+
+        Try
+            '--------------------------------------------------------------------------
+            '--Create SubJobs
+            '--------------------------------------------------------------------------
+
+            If iLevel <= 0 Then
+                Dim bUseRootOffsetDays As Boolean
+                Dim clsWorkCentre As clsDefaultValueVar = New clsDefaultValueVar(typConnection, "WORK_CENTRE")
+                If clsWorkCentre.GetValue_DefaultValue("USE_OFFSET_DAYS") = clsYesNoVar.GetValue(typConnection, YesNoType.YES, ReturnTypes.Value) Then
+                    bUseRootOffsetDays = True
+                End If
+                clsCommonFunctions.DebugWriteline("clsMFGJob(904) BOM " & typMFG_Job.BOMDetails.Processes.Count() & " proc:" & typMFG_Job.Processes.Count())
+                typMFG_Job._SubJobs = GetSubJobs(typMFG_Job, iLevel, typConnection, 0, bUseRootOffsetDays, typMFG_Job.Processes)
+            End If
+
+            If typMFG_Job._SubJobs IsNot Nothing Then
+                _lParentJobID = typMFG_Job.ID
+                Dim lParentJobID As Long = typMFG_Job.ID
+                If iLevel <= 1 Then
+                    _lParentJobID = _lParentJobID0
+                End If
+                With typMFG_Job
+                    For iSubJob As Integer = 0 To ._SubJobs.Count - 1
+                        ._SubJobs(iSubJob).JobNumber = " "
+                        ._SubJobs(iSubJob).ParentJobID = lParentJobID
+                        ._SubJobs(iSubJob).TopMostJobID = _lParentJobID0
+                        ._SubJobs(iSubJob).RunReference = _sRunReference0
+                        ._SubJobs(iSubJob).ChassisID = _lChassisID0
+                        ._SubJobs(iSubJob)._CreateSubJob = True
+                        ' The parent is the latest job, by process ID, in this top job's tree with
+                        ' a process line for the sub-job's product and BOM. If there is no match,
+                        ' the current job is the parent.
+                        ._SubJobs(iSubJob).ParentJobID = GetParentJobID(typConnection, _lParentJobID0, ._SubJobs(iSubJob).ProductID, ._SubJobs(iSubJob).BOMID)
+                        If ._SubJobs(iSubJob).ParentJobID = 0 Then ._SubJobs(iSubJob).ParentJobID = lParentJobID
+                        '--------- recursive---------------
+                        clsCommonFunctions.DebugWriteline("InsertMFG_Job(1012) level:" & .JobNumber & " " & ._SubJobs(iSubJob)._iLevel & " subJob:" & iSubJob & ._SubJobs(iSubJob).BOMDetails.Name)
+                        ' The recursive insert uses the sub-job's own _iLevel, which decides its
+                        ' number format and whether it writes the top-level fields.
+                        bOK = InsertMFG_Job(._SubJobs(iSubJob), bAllowNegativeStock, typConnection, True, dtsVarAllocate, dtvParts, dtvCompleteJob, bIsComplete, ._SubJobs(iSubJob)._iLevel, bUpdateCommittedStock)
+
+                        ' The loop stops at the first failed sub-job and returns False. Undoing
+                        ' the jobs already inserted is left to the owner of the transaction.
+                        If bOK = False Then Exit For
+                        '-----------------------------------
+                    Next iSubJob
+                End With
+            End If
+
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return bOK
+    End Function
+
+    ''' <summary>
+    ''' lTopJobID is a String converted with Val, so non-numeric text becomes 0. The function
+    ''' returns 0 when no row matches or an error occurs.
+    ''' </summary>
+    Public Shared Function GetParentJobID(ByVal typConnection As IConnectionVars, ByVal lTopJobID As String, ByVal lProductID As Long, ByVal lBOMID As Long) As Long
+        Dim sSQL As String = ""
+        Dim dtsEmployee As DataSet
+        Dim lJobID As Long = 0
+        Try
+            sSQL = "SELECT PRC.JobID FROM MFG_JobProcess PRC "
+            sSQL = sSQL & " JOIN MFG_Job JOB on JOB.ID = PRC.JobID "
+            sSQL = sSQL & " WHERE JOB.TopMostJobID = " & CLng(Val(lTopJobID))
+            sSQL = sSQL & " AND PRC.ProductID = " & lProductID  ' processing.ProductID/selected item ID
+            sSQL = sSQL & " AND PRC.OtherBOMID = " & lBOMID
+            sSQL = sSQL & " ORDER BY PRC.ID DESC "
+            dtsEmployee = typConnection.dbcConnector.GetDataSet(sSQL)
+            If typConnection.dbcConnector.DatasetIsEmpty(dtsEmployee) <> TrueFalseErrorType.False Then
+                '-- no value 
+            Else
+                ' The string value is implicitly converted to Long on assignment.
+                lJobID = dtsEmployee.Tables(0).Rows(0).Item("JobID").ToString()
+            End If
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return lJobID
+    End Function
+
+    Public Shared Function MakeProduct(ByVal typConnection As IConnectionVars,
+                                       ByVal lProductID As Long, ByVal decSOHQuantity As Decimal,
+                                       ByVal lWarehouseID As Long, ByVal lMFGWarehouseID As Long,
+                                       ByVal lSalesOrderLineID As Long, ByVal lChassisID As Long,
+                                       ByVal bCheckUnique As Boolean, ByVal bWithinTxn As Boolean,
+                                       Optional bComplete As Boolean = True) As Boolean
+        Dim bOK As Boolean = False
+        Try
+
+            Dim sSQL As String = ""
+            Dim dtsData As DataSet
+            Dim sRunReference As String = ""
+            Dim typMFG_Job As New cls_MFG_Job
+            Dim JobNewStatus As Long = clsParamVar.GetID(typConnection, "MFG_JOB_STATUS", 2, ReturnTypes.ID, False)
+            Dim lCancelledStatusID As Long = clsParamVar.GetID(typConnection, "MFG_JOB_STATUS", -1, ReturnTypes.ID, False)
+
+            Dim bCreateAllLevels As Boolean = True
+            Dim lWorkCentreID As Long = 0
+
+            ' With no manufacturing warehouse given, the finished goods warehouse is used for
+            ' both.
+            If lMFGWarehouseID <= 0 Then lMFGWarehouseID = lWarehouseID
+
+            ' An existing job for this product and chassis counts as success, and no new job is
+            ' created.
+            If lChassisID > 0 And bCheckUnique Then
+                sSQL = "SELECT MFG_Job.ID from MFG_Job where ProductID = " & lProductID & " AND ChassisID = " & lChassisID
+                dtsData = typConnection.dbcConnector.GetDataSet(sSQL)
+                If typConnection.dbcConnector.DatasetIsEmpty(dtsData) <> TrueFalseErrorType.False Then
+                Else
+                    Return True
+                End If
+
+                sSQL = "SELECT JOB.ID from MFG_Job JOB "
+                sSQL = sSQL & " LEFT JOIN MFG_JobProcess JPR on JPR.JobID = JOB.ID "
+                ' The condition on JPR means only jobs with a matching process line count.
+                ' Cancelled jobs are ignored only in this check.
+                sSQL = sSQL & " WHERE JPR.ProductID = " & lProductID & " AND JOB.ChassisID = " & lChassisID
+                sSQL = sSQL & " AND JOB.StatusID <> " & lCancelledStatusID
+                dtsData = typConnection.dbcConnector.GetDataSet(sSQL)
+                If typConnection.dbcConnector.DatasetIsEmpty(dtsData) <> TrueFalseErrorType.False Then
+                Else
+                    Return True
+                End If
+
+            End If
+            ' One job per product and sales order line, and an existing one also returns True.
+            If lSalesOrderLineID > 0 And bCheckUnique Then
+                sSQL = "SELECT MFG_Job.ID from MFG_Job "
+                sSQL = sSQL & " where ProductID = " & lProductID & " AND SalesOrderLineID = " & lSalesOrderLineID
+                dtsData = typConnection.dbcConnector.GetDataSet(sSQL)
+                If typConnection.dbcConnector.DatasetIsEmpty(dtsData) <> TrueFalseErrorType.False Then
+                Else
+                    Return True
+                End If
+            End If
+
+            sRunReference = ""
+            'get New run reference
+            sSQL = "SELECT MAX(RunReference) from MFG_Job where ChassisID = " & lChassisID
+            sSQL = sSQL & " AND DateCompleted is NULL "
+            dtsData = typConnection.dbcConnector.GetDataSet(sSQL)
+            If typConnection.dbcConnector.DatasetIsEmpty(dtsData) <> TrueFalseErrorType.False Then
+            Else
+                If IsDBNull(dtsData.Tables(0).Rows(0)(0)) Then
+                Else
+                    sRunReference = dtsData.Tables(0).Rows(0)(0)
+                End If
+            End If
+            typMFG_Job = New cls_MFG_Job
+            With typMFG_Job
+                'header
+                .JobDate = Date.Today
+                .WarehouseID = lMFGWarehouseID
+                .FGWarehouseID = lWarehouseID
+                .SalesOrderLineID = lSalesOrderLineID
+                .RunReference = sRunReference
+                .StatusID = JobNewStatus
+                .ChassisID = lChassisID
+                .IsRunReleased = YesNoType.YES
+                .ScheduledStartDate = Date.Today
+                .ScheduledFinishDate = Date.Today
+                .DateRequired = Date.Today
+                .SpecialJobFlag = 1
+                .Quantity = CDbl(decSOHQuantity)
+                .ProductID = lProductID
+                .CompletedQuantity = 0
+                .OutstandingQuantity = .Quantity - .CompletedQuantity
+                ._CreateSubJob = True
+                ._CreateAllLevels = True
+                ._UseExistingStock = True
+            End With
+            bOK = LoadRouting(typConnection, typMFG_Job)
+            ' A RoutingID of 0 means the product has no default routing, so no job is made and the
+            ' product code and description are shown.
+            If typMFG_Job.RoutingID = 0 Then
+                Dim typProduct As cls_Product = clsProduct.GetProduct(typConnection, lProductID, False, True)
+                typConnection.chlHandler.MLMsg_Handler("clsMFGJob_14", MsgBoxStyle.Exclamation, "[" & typProduct.Code & "] " & typProduct.ShortDescription)
+                Return False
+            End If
+            Dim iOperation As Integer = 0
+            Dim iProcess As Integer
+            For iProcess = 0 To typMFG_Job.Processes.Length - 1
+                With typMFG_Job.Processes(iProcess)
+                    iOperation += 1
+                    ' Sorting positions are 1-based and follow the process order, for example 1,
+                    ' 2, 3.
+                    .SortingPosition = iOperation
+
+                    If .OtherBOMID > 0 Then
+                        .OtherBOMName = ._Description
+                        If .WorkCentreID = 0 Then
+                            .WorkCentreID = GetJobWorkCentreID(typConnection, .OtherBOMID, lWorkCentreID)
+                        End If
+                    End If
+                    If .TopLevel = 0 Then
+                        ' do not show SOH on subassembly lines
+                        With typMFG_Job.Processes(iProcess)
+                            If ._ParentDebitAssemblyOnly = False Then
+                                If ._ParentMultiplier <> 0 Then
+                                    ' For example, a multiplier of 2 and a quantity of 3 give an
+                                    ' SOH quantity of 6. A zero multiplier means the quantity is
+                                    ' used as it is.
+                                    .SOHQuantity = (._ParentMultiplier * .Quantity)
+                                Else
+                                    .SOHQuantity = .Quantity
+                                End If
+                            Else
+                                ' Lines flagged _ParentDebitAssemblyOnly get an SOH quantity of 0.
+                                .SOHQuantity = 0
+                            End If
+                        End With
+                    End If
+                End With
+                typMFG_Job.Processes(iProcess) = typMFG_Job.Processes(iProcess)
+            Next
+            Dim bCreateSubJob As Boolean = True
+            Dim typStock As DataSet = Nothing
+            Dim dtvVarAllocate As DataView = Nothing
+            Dim bIsRoutingComplete As Boolean = False
+            Dim bUpdateCommittedStock As Boolean = True
+
+            typMFG_Job.VarianceLines = New cls_MFG_JobVariance() {}
+            Dim clsSlaveMFGJob As New clsMFGJob(typConnection)
+
+            bOK = True
+            ' If BeginTransaction fails, Exit Try leaves with bOK True and no job inserted.
+            If Not bWithinTxn Then
+                If typConnection.dbcConnector.BeginTransaction = False Then
+                    Exit Try
+                End If
+            End If
+            ' bWithinTxn True makes InsertMFG_Job leave the commit to this method.
+            bOK = clsSlaveMFGJob.InsertMFG_Job(typMFG_Job, bCreateSubJob, typConnection, True, typStock, Nothing,
+                                            dtvVarAllocate, bIsRoutingComplete, 0, bUpdateCommittedStock)
+            If Not bWithinTxn Then
+                If bOK Then
+                    bOK = typConnection.dbcConnector.CommitTransaction
+                End If
+            End If
+
+            ' _lParentJobID0 is set by the insert on clsSlaveMFGJob, so completion targets the
+            ' top-level job. Inside a caller's transaction only a completion request is made.
+            If bOK And bComplete And clsSlaveMFGJob._lParentJobID0 > 0 Then
+                'Complete request 
+                If bWithinTxn Then
+                    clsSlaveMFGJob.MFGJobCompleteRequest(clsSlaveMFGJob._lParentJobID0, typConnection.chlHandler.UserID, True,
+                                                         False, False, bWithinTxn)
+                Else
+                    'complete parent job directly
+                    clsSlaveMFGJob.MFGJobComplete(clsSlaveMFGJob._lParentJobID0, typConnection.chlHandler.UserID, typConnection, True, False)
+                End If
+            End If
+
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return bOK
+
+    End Function
+    ''' <summary>
+    ''' typMFGJOb is filled in place with the routing, BOM, operation lines and processes of the
+    ''' product's default routing.
+    ''' </summary>
+    Private Shared Function LoadRouting(ByVal typConnection As IConnectionVars, ByRef typMFGJOb As cls_MFG_Job) As Boolean
+        Dim bReturnOK As Boolean = False
+        Try
+            Dim clsJobProcess As New clsMFGJobProcess(typConnection)
+            Dim clsJobOperation As New clsMFGJobOperation(typConnection)
+            Dim typBOM As New cls_MFG_BOM
+            Dim typRoutingDetail As cls_MFG_RoutingDetail
+            Dim dtvOuterRoutingOperations As DataView
+            Dim dtvOuterJobOperations As DataView = Nothing
+
+            Dim iRoutingOpNr As Integer
+
+            Dim sSQL As String = ""
+            Dim dtsGeneric As DataSet
+
+            Dim lRoutingID As Long = 0
+
+            sSQL = clsRoutingDetail.GetSQL_GetProductDefaultRoutingID(typMFGJOb.ProductID, typConnection, 0)
+            dtsGeneric = typConnection.dbcConnector.GetDataSet(sSQL)
+            If typConnection.dbcConnector.DatasetIsEmpty(dtsGeneric) <> TrueFalseErrorType.False Then
+                '-- no default Routing. leave RoutingID
+            Else
+                '-- default Routing.  fill RoutingID
+                lRoutingID = dtsGeneric.Tables(0).Rows(0).Item("ID")
+            End If
+            ' This is 0 when the product has no default routing, and the caller tests for that.
+            typMFGJOb.RoutingID = lRoutingID
+
+            Dim bNoErrorMsg As Boolean = True
+            typRoutingDetail = clsRoutingDetail.GetMFG_RoutingDetail(lRoutingID, typConnection, False, bNoErrorMsg)
+            typMFGJOb.RoutingDetails = typRoutingDetail
+            typMFGJOb.BOMDetails = typRoutingDetail.BOMDetails
+            typMFGJOb._PreviousQuantity = 0
+
+            dtvOuterRoutingOperations = clsRoutingOperation.GetRoutingOperationLines(lRoutingID, typConnection, bNoErrorMsg)
+            ' The view is always Nothing here, so an empty job-operation view is created for ID 0
+            ' and the routing operations are merged into it.
+            If dtvOuterJobOperations Is Nothing Then
+                dtvOuterJobOperations = clsJobOperation.GetMFGJobOperationLines(0)
+            Else
+                If dtvOuterJobOperations.Count > 0 Then
+                    dtvOuterJobOperations.Table.Rows.Clear()
+                    dtvOuterJobOperations.Table.AcceptChanges()
+                End If
+            End If
+            dtvOuterJobOperations.Table.DataSet.Merge(dtvOuterRoutingOperations.Table.DataSet)
+
+            If dtvOuterJobOperations.Count > 0 Then
+                For iOperations As Integer = 0 To dtvOuterJobOperations.Count - 1
+                    With dtvOuterJobOperations(iOperations)
+                        ' The routing's original ID, quantity and hours are kept in the Rout
+                        ' columns alongside the job values.
+                        .Item("RoutingOpID") = .Item("ID")
+                        .Item("RoutQuantity") = .Item("Quantity")
+                        .Item("RoutSetupHours") = .Item("SetupHours")
+                        .Item("RoutFabHours") = .Item("FabricationHours")
+                    End With
+                Next
+            End If
+            Try
+                typMFGJOb.OperationLines = New cls_MFG_JobOperation() {}
+                Dim typOperation As cls_MFG_JobOperation
+                Dim iIndex As Integer
+                For iRoutingOpNr = 0 To dtvOuterJobOperations.Count - 1
+                    typOperation = clsJobOperation.Populate_MFG_JobOperation(dtvOuterJobOperations, iRoutingOpNr)
+                    iIndex = typMFGJOb.OperationLines.Length
+                    ' The array grows by one element for each routing operation.
+                    ReDim Preserve typMFGJOb.OperationLines(iIndex)
+                    typMFGJOb.OperationLines(iIndex) = typOperation
+                Next
+                bReturnOK = True
+            Catch ex As Exception
+                typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+                bReturnOK = False
+            End Try
+
+            If bReturnOK Then
+                ' RoutingID is reset to the ID of the loaded routing detail, and processes are
+                ' taken from that routing's BOM.
+                typMFGJOb.RoutingID = typRoutingDetail.ID
+                typMFGJOb.WorkCentreID = typRoutingDetail.WorkCentreID
+                typMFGJOb.BOMID = typRoutingDetail.BOMID
+                typMFGJOb.Processes = typRoutingDetail.BOMDetails.Processes
+                If typMFGJOb.Processes IsNot Nothing Then
+                    clsCommonFunctions.DebugWriteline("clsMFGJob(1313) processes?: " & typMFGJOb.Processes.Length)
+                End If
+                bReturnOK = True
+            End If
+        Catch ex As Exception
+            clsCommonFunctions.DebugWriteline("clsMFGJob(1316)*ERR  " & ex.Message)
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            bReturnOK = False
+        End Try
+
+        Return bReturnOK
+    End Function
+    ''' <summary>
+    ''' This turns a forecast job into a live one by rolling back its commitments, committing stock
+    ''' and setting the new status, all in one transaction.
+    ''' </summary>
+    Public Function ConfirmForecastJob(ByVal lJobID As Long) As Boolean
+        Dim typMFGJob As cls_MFG_Job
+        Dim sSQL As String = ""
+        Dim dtvJobAllocated As DataView
+
+        Try
+            Dim clsVariance As New clsMFGJobVariance(_typConnection)
+
+            typMFGJob = GetMFG_Job(lJobID, False, True)
+            ' Only jobs whose status matches MFG_JOB_STATUS parameter 6 can be confirmed. Any
+            ' other status shows a message and returns False.
+            If typMFGJob.StatusID <> clsParamVar.GetID(_typConnection, "MFG_JOB_STATUS", 6, ReturnTypes.ID, False) Then
+                _chlHandler.MLMsg_Handler("clsMFGJob_4", MsgBoxStyle.Exclamation)
+                Return False
+            End If
+
+            ' The variance lines are filled before the transaction opens.
+            clsVariance.PopulateVarianceLines(typMFGJob)
+
+            Dim bOK As Boolean = False
+            With _dbcConnector
+                ' If BeginTransaction fails, bOK stays False and the method returns without a
+                ' message.
+                If .BeginTransaction Then
+
+
+                    sSQL = GetSQL_RollbackCommitments(typMFGJob, True)
+                    bOK = .ExecTransaction(sSQL)
+
+                    ' CommitStock runs only after the rollback SQL succeeds, and both are in the
+                    ' same transaction. If either fails, neither takes effect.
+                    If bOK Then bOK = CommitStock(typMFGJob, False)
+
+
+                    If bOK Then
+                        ' The new status is MFG_JOB_STATUS parameter 2, the same one MakeProduct
+                        ' gives new jobs.
+                        sSQL = GetSQL_UpdateStatus(typMFGJob.ID, clsParamVar.GetID(_typConnection, "MFG_JOB_STATUS", 2, ReturnTypes.ID, False))
+                        bOK = .ExecTransaction(sSQL)
+                    End If
+
+
+                    If bOK Then
+                        bOK = .CommitTransaction()
+                    End If
+                    If bOK = False Then
+                        .RollbackTransaction()
+
+                        _chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, .GetErrorException, MsgBoxStyle.Critical)
+                    End If
+                End If
+            End With
+            Return bOK
+
+        Catch ex As Exception
+            _chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            Return False
+        End Try
+    End Function
+
+
+End Class

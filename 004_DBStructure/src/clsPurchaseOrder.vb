@@ -1,0 +1,476 @@
+Option Strict On
+
+Imports System.Xml.Serialization
+Imports AdvancedTextBox
+Imports CentralHandlerLibrary
+Imports CommonLibrary
+Imports DBConnector
+Imports LANTAVIA.Entities
+Imports LANTAVIA.Enums
+Imports LANTAVIA.Interfaces
+Imports LogSystem
+Imports ManageParameters
+Imports Microsoft.VisualBasic
+
+Partial Public Class clsPurchaseOrder
+    Implements iGetDetails
+
+#Region " Parameter functions "
+
+    ''' <summary>
+    ''' Returns the SQL command that inserts a PurchaseOrder record built from the class properties
+    ''' </summary>
+    ''' <param name="typPurchaseOrder">Entity class containing the values to insert</param>
+    ''' <param name="sOrderNo">Order number value to insert, if any</param>
+    ''' <returns>String containing the sql INSERT command</returns>
+    Public Shared Function GetSQL_Insert_PurchaseOrder(typPurchaseOrder As cls_PurchaseOrder, ByVal typConnection As IConnectionVars,
+    Optional ByVal sOrderNo As String = "") As String
+
+        Dim sSQLCommand As String = ""
+
+        Try
+            With typPurchaseOrder
+                'SC-6460 - Buy exchange rate originally set.
+                .BuyExchangeRateOrig = .BuyExchangeRate
+                ' The insert always overwrites the original rate and currency with the current
+                ' ones, and it does so on the caller's entity, so the object passed in keeps these
+                ' values after the call. Example: CurrencyID 5 at rate 1.3 stores OrigCurrencyID 5
+                ' and BuyExchangeRateOrig 1.3, whatever the entity held before.
+                .OrigCurrencyID = .CurrencyID
+                ' Build the INSERT string
+                sSQLCommand = " INSERT INTO [PurchaseOrder] "
+                sSQLCommand &= " ( "
+                'SC-6544
+                If sOrderNo > "" Then
+                    ' Column and value lists are matched by position. This condition must stay the
+                    ' same as the one in the VALUES part. Otherwise every later value lands in the
+                    ' wrong column or the counts differ. A Nothing order number compares equal to
+                    ' "", so it also leaves OrderNo out.
+                    sSQLCommand &= "  [OrderNo], "
+                End If
+                ' Any column added here needs a value at the same position in VALUES, plus
+                ' matching entries in the UPDATE and SELECT builders.
+                sSQLCommand &= " [BackOrderNo] " '[ID] , NOT inserted here in the general script
+                sSQLCommand &= ", [PrincipalID] "
+                sSQLCommand &= ", [SupplierID] "
+                sSQLCommand &= ", [SupplierManFlag] "
+                sSQLCommand &= ", [SupplierName] "
+                sSQLCommand &= ", [SupplierAddressID] "
+                sSQLCommand &= ", [SupplierSenderReceiverID] "
+                sSQLCommand &= ", [SupplierContact] "
+                sSQLCommand &= ", [SupplierTelephone] "
+                sSQLCommand &= ", [SupplierFax] "
+                sSQLCommand &= ", [WarehouseID] "
+                sSQLCommand &= ", [ReceiverManFlag] "
+                sSQLCommand &= ", [ReceiverName] "
+                sSQLCommand &= ", [ReceiverAddressID] "
+                sSQLCommand &= ", [ReceiverContact] "
+                sSQLCommand &= ", [ReceiverTelephone] "
+                sSQLCommand &= ", [OrderDate] "
+                sSQLCommand &= ", [DateWanted] "
+                sSQLCommand &= ", [AllowEarlyFlag] "
+                sSQLCommand &= ", [AllowBackorderFlag] "
+                sSQLCommand &= ", [ShipVia] "
+                sSQLCommand &= ", [CustomerOrderID] "
+                sSQLCommand &= ", [Reference] "
+                sSQLCommand &= ", [OrderTypeID] "
+                sSQLCommand &= ", [EnteredByID] "
+                sSQLCommand &= ", [PrintedFlag] "
+                sSQLCommand &= ", [CurrencyID] "
+                sSQLCommand &= ", [BuyExchangeRate] "
+                sSQLCommand &= ", [BuyExchangeRateOrig] "
+                'SC-6966
+                sSQLCommand &= ", OrigCurrencyID "
+                sSQLCommand &= ", [StatusID] "
+                sSQLCommand &= ", [FinancialStatusID] "
+                sSQLCommand &= ", [ETADate] "
+                sSQLCommand &= ", [Instructions] "
+                sSQLCommand &= ", [OrderNotes] "
+                sSQLCommand &= ", [DeliveryDocketNo] "
+                sSQLCommand &= ", [ReceiptDate] "
+                sSQLCommand &= ", [ReceiptedByID] "
+                sSQLCommand &= ", [ReceiptNotes] "
+                sSQLCommand &= ", [SubTotal] "
+                sSQLCommand &= ", [TotalExtraCharges] "
+                sSQLCommand &= ", [Tax] "
+                sSQLCommand &= ", [TotalAmount] "
+                sSQLCommand &= ", [LocalSubTotal] "
+                sSQLCommand &= ", [LocalTotalExtraCharges] "
+                sSQLCommand &= ", [LocalTax] "
+                sSQLCommand &= ", [LocalTotalAmount] "
+                sSQLCommand &= ", [LastUpdatedByID] "
+                sSQLCommand &= ", [LastUpdated] "
+                sSQLCommand &= ", [ChargeZoneID] "
+                sSQLCommand &= ", [OverseasOrder] "
+                sSQLCommand &= ", [InvoiceID] "
+                sSQLCommand &= ", [MaxNumberUsed] "
+                sSQLCommand &= ", [ExtMovementFlag] "
+                sSQLCommand &= ", [AuthorisedByID] "
+                sSQLCommand &= ", [ExportedDate] "
+                sSQLCommand &= ", [CostsNotUpdated] "
+                sSQLCommand &= ", [IncotermID] "
+                sSQLCommand &= ", [CostPort] "
+                sSQLCommand &= ", [PaymentTermsID] "
+                sSQLCommand &= ", [SalesOrderID] "
+                sSQLCommand &= ", [DateCreated] "
+                sSQLCommand &= ", [IsReCalcExchangeRate] "
+                sSQLCommand &= ", [ExpectedCartons] "
+                sSQLCommand &= ", [AllowReceiptByCarton] "
+                sSQLCommand &= ", [TotalCartons] "
+                If ._IsReceipt Then
+                    ' ActualReceiptDate is listed only for a receipt save, and the value side
+                    ' below uses the same _IsReceipt test. A non-receipt insert leaves the column
+                    ' to its table default.
+                    sSQLCommand &= ", [ActualReceiptDate] "
+                End If
+                sSQLCommand &= ", [StockReportedFlag] " 'SC-8177 / SC-7680
+                sSQLCommand &= " ) "
+                sSQLCommand &= " VALUES "
+                sSQLCommand &= " ( "
+                'SC-6544
+                If sOrderNo > "" Then
+                    ' This has to stay in step with the OrderNo column added above.
+                    sSQLCommand &= typConnection.dbcConnector.Str2SQL(sOrderNo) & "  , "
+                End If
+
+                ' Text and date values go through Str2SQL and Date2SQL. Numeric values are
+                ' appended using their default string form.
+                sSQLCommand &= " " & typConnection.dbcConnector.Str2SQL(.BackOrderNo)
+                sSQLCommand &= ", " & .PrincipalID
+                sSQLCommand &= ", " & .SupplierID
+                sSQLCommand &= ", " & CInt(.SupplierManFlag)
+                sSQLCommand &= ", " & typConnection.dbcConnector.Str2SQL(.SupplierName)
+                sSQLCommand &= ", " & .SupplierAddressID
+                sSQLCommand &= ", " & .SupplierSenderReceiverID
+                sSQLCommand &= ", " & typConnection.dbcConnector.Str2SQL(.SupplierContact)
+                sSQLCommand &= ", " & typConnection.dbcConnector.Str2SQL(.SupplierTelephone)
+                sSQLCommand &= ", " & typConnection.dbcConnector.Str2SQL(.SupplierFax)
+                sSQLCommand &= ", " & .WarehouseID
+                sSQLCommand &= ", " & CInt(.ReceiverManFlag)
+                sSQLCommand &= ", " & typConnection.dbcConnector.Str2SQL(.ReceiverName)
+                sSQLCommand &= ", " & .ReceiverAddressID
+                sSQLCommand &= ", " & typConnection.dbcConnector.Str2SQL(.ReceiverContact)
+                sSQLCommand &= ", " & typConnection.dbcConnector.Str2SQL(.ReceiverTelephone)
+                sSQLCommand &= ", " & typConnection.dbcConnector.Date2SQL(.OrderDate)
+                sSQLCommand &= ", " & typConnection.dbcConnector.Date2SQL(.DateWanted)
+                sSQLCommand &= ", " & CInt(.AllowEarlyFlag)
+                sSQLCommand &= ", " & CInt(.AllowBackorderFlag)
+                sSQLCommand &= ", " & typConnection.dbcConnector.Str2SQL(.ShipVia)
+                sSQLCommand &= ", " & .CustomerOrderID
+                sSQLCommand &= ", " & typConnection.dbcConnector.Str2SQL(.Reference)
+                sSQLCommand &= ", " & .OrderTypeID
+                sSQLCommand &= ", " & .EnteredByID
+                sSQLCommand &= ", " & CInt(.PrintedFlag)
+                sSQLCommand &= ", " & .CurrencyID
+                sSQLCommand &= ", " & .BuyExchangeRate
+                sSQLCommand &= ", " & .BuyExchangeRateOrig
+                'SC-6966
+                sSQLCommand &= ", " & .OrigCurrencyID
+                sSQLCommand &= ", " & .StatusID
+                sSQLCommand &= ", " & .FinancialStatusID
+                sSQLCommand &= ", " & typConnection.dbcConnector.Date2SQL(.ETADate)
+                sSQLCommand &= ", " & typConnection.dbcConnector.Str2SQL(.Instructions)
+                sSQLCommand &= ", " & typConnection.dbcConnector.Str2SQL(.OrderNotes)
+                sSQLCommand &= ", " & typConnection.dbcConnector.Str2SQL(.DeliveryDocketNo)
+                sSQLCommand &= ", " & typConnection.dbcConnector.Date2SQL(.ReceiptDate)
+                sSQLCommand &= ", " & .ReceiptedByID
+                sSQLCommand &= ", " & typConnection.dbcConnector.Str2SQL(.ReceiptNotes)
+                sSQLCommand &= ", " & .SubTotal
+                sSQLCommand &= ", " & .TotalExtraCharges
+                sSQLCommand &= ", " & .Tax
+                sSQLCommand &= ", " & .TotalAmount
+                sSQLCommand &= ", " & .LocalSubTotal
+                sSQLCommand &= ", " & .LocalTotalExtraCharges
+                sSQLCommand &= ", " & .LocalTax
+                sSQLCommand &= ", " & .LocalTotalAmount
+                sSQLCommand &= ", " & .LastUpdatedByID
+                ' LastUpdated comes from the server clock on insert, and the entity's LastUpdated
+                ' value is ignored here. The update writes the entity value instead.
+                sSQLCommand &= ", Getdate() "
+                sSQLCommand &= ", " & .ChargeZoneID
+                sSQLCommand &= ", " & CInt(.OverseasOrder)
+                sSQLCommand &= ", " & .InvoiceID
+                sSQLCommand &= ", " & .MaxNumberUsed
+                sSQLCommand &= ", " & CInt(.ExtMovementFlag)
+                sSQLCommand &= ", " & .AuthorisedByID
+                sSQLCommand &= ", " & typConnection.dbcConnector.Date2SQL(.ExportedDate)
+                sSQLCommand &= ", " & CInt(.CostsNotUpdated)
+                sSQLCommand &= ", " & .IncotermID
+                sSQLCommand &= ", " & typConnection.dbcConnector.Str2SQL(.CostPort)
+                sSQLCommand &= ", " & .PaymentTermsID
+                sSQLCommand &= ", " & .SalesOrderID
+                ' DateCreated is always the server time at insert. The update writes the entity's
+                ' DateCreated back, so the entity must carry the value read from the row.
+                sSQLCommand &= ", GETDATE()"
+                sSQLCommand &= ", " & .IsReCalcExchangeRate
+                sSQLCommand &= ", " & .ExpectedCartons
+                sSQLCommand &= ", " & CInt(.AllowReceiptByCarton)
+                sSQLCommand &= ", " & .TotalCartons
+                If ._IsReceipt Then
+                    ' Today and ReceiptDate use the client clock. A receipt dated today gets the
+                    ' exact server time. Any other day is stored as the end of that day, so it
+                    ' sorts after everything else received on that date.
+                    If (.ReceiptDate.Date = Today) Then
+                        sSQLCommand &= ", GetDate() "
+                    Else
+                        sSQLCommand &= ", " & typConnection.dbcConnector.Date2SQL(clsCommonFunctions.DateEndofDay(.ReceiptDate, typConnection))
+                    End If
+                End If
+                sSQLCommand &= ", " & CInt(.StockReportedFlag) 'SC-8177 / SC-7680
+                sSQLCommand &= " ) "
+            End With
+        Catch ex As Exception
+            ' On any failure the caller gets a statement that logs the method name instead of a
+            ' half-built command. If it is executed, it runs the logging procedure and changes no
+            ' PurchaseOrder row. The error is also passed to the handler as critical.
+            sSQLCommand = "EXEC LogCriticalError '" & System.Reflection.MethodBase.GetCurrentMethod().Name & "'"
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return sSQLCommand
+    End Function
+
+    ''' <summary>
+    ''' Returns the SQL command that updates a PurchaseOrder record from the class properties
+    ''' </summary>
+    ''' <param name="typPurchaseOrder">Entity class containing the values to update</param>
+    ''' <returns>String containing the sql UPDATE command</returns>
+    Public Shared Function GetSQL_Update_PurchaseOrder(typPurchaseOrder As cls_PurchaseOrder, ByVal typConnection As IConnectionVars) As String
+
+        Dim sSQLCommand As String = ""
+
+        Try
+            With typPurchaseOrder
+                'SC-6460 - Buy exchange rate originally set.
+                If .BuyExchangeRateOrig = 0 Or .OrigCurrencyID = 0 Then
+                    .BuyExchangeRateOrig = .BuyExchangeRate
+                    .OrigCurrencyID = .CurrencyID
+                End If
+                ' Build the UPDATE string
+                sSQLCommand = " UPDATE [PurchaseOrder] "
+                sSQLCommand &= " SET "
+                ' OrderNo is always written from the entity, so the entity must hold the stored
+                ' order number. An empty value here replaces it.
+                sSQLCommand &= " [OrderNo] = " & typConnection.dbcConnector.Str2SQL(.OrderNo)
+                sSQLCommand &= ", [BackOrderNo] = " & typConnection.dbcConnector.Str2SQL(.BackOrderNo)
+                sSQLCommand &= ", [PrincipalID] = " & .PrincipalID
+                sSQLCommand &= ", [SupplierID] = " & .SupplierID
+                sSQLCommand &= ", [SupplierManFlag] = " & CInt(.SupplierManFlag)
+                sSQLCommand &= ", [SupplierName] = " & typConnection.dbcConnector.Str2SQL(.SupplierName)
+                sSQLCommand &= ", [SupplierAddressID] = " & .SupplierAddressID
+                sSQLCommand &= ", [SupplierSenderReceiverID] = " & .SupplierSenderReceiverID
+                sSQLCommand &= ", [SupplierContact] = " & typConnection.dbcConnector.Str2SQL(.SupplierContact)
+                sSQLCommand &= ", [SupplierTelephone] = " & typConnection.dbcConnector.Str2SQL(.SupplierTelephone)
+                sSQLCommand &= ", [SupplierFax] = " & typConnection.dbcConnector.Str2SQL(.SupplierFax)
+                sSQLCommand &= ", [WarehouseID] = " & .WarehouseID
+                sSQLCommand &= ", [ReceiverManFlag] = " & CInt(.ReceiverManFlag)
+                sSQLCommand &= ", [ReceiverName] = " & typConnection.dbcConnector.Str2SQL(.ReceiverName)
+                sSQLCommand &= ", [ReceiverAddressID] = " & .ReceiverAddressID
+                sSQLCommand &= ", [ReceiverContact] = " & typConnection.dbcConnector.Str2SQL(.ReceiverContact)
+                sSQLCommand &= ", [ReceiverTelephone] = " & typConnection.dbcConnector.Str2SQL(.ReceiverTelephone)
+                sSQLCommand &= ", [OrderDate] = " & typConnection.dbcConnector.Date2SQL(.OrderDate)
+                sSQLCommand &= ", [DateWanted] = " & typConnection.dbcConnector.Date2SQL(.DateWanted)
+                sSQLCommand &= ", [AllowEarlyFlag] = " & CInt(.AllowEarlyFlag)
+                sSQLCommand &= ", [AllowBackorderFlag] = " & CInt(.AllowBackorderFlag)
+                sSQLCommand &= ", [ShipVia] = " & typConnection.dbcConnector.Str2SQL(.ShipVia)
+                sSQLCommand &= ", [CustomerOrderID] = " & .CustomerOrderID
+                sSQLCommand &= ", [Reference] = " & typConnection.dbcConnector.Str2SQL(.Reference)
+                sSQLCommand &= ", [OrderTypeID] = " & .OrderTypeID
+                sSQLCommand &= ", [EnteredByID] = " & .EnteredByID
+                sSQLCommand &= ", [PrintedFlag] = " & CInt(.PrintedFlag)
+                sSQLCommand &= ", [CurrencyID] = " & .CurrencyID
+                sSQLCommand &= ", [BuyExchangeRate] = " & .BuyExchangeRate
+                sSQLCommand &= ", [BuyExchangeRateOrig] = " & .BuyExchangeRateOrig
+                sSQLCommand &= ", OrigCurrencyID = " & .OrigCurrencyID
+                sSQLCommand &= ", [StatusID] = " & .StatusID
+                sSQLCommand &= ", [FinancialStatusID] = " & .FinancialStatusID
+                sSQLCommand &= ", [ETADate] = " & typConnection.dbcConnector.Date2SQL(.ETADate)
+                sSQLCommand &= ", [Instructions] = " & typConnection.dbcConnector.Str2SQL(.Instructions)
+                sSQLCommand &= ", [OrderNotes] = " & typConnection.dbcConnector.Str2SQL(.OrderNotes)
+                sSQLCommand &= ", [DeliveryDocketNo] = " & typConnection.dbcConnector.Str2SQL(.DeliveryDocketNo)
+                sSQLCommand &= ", [ReceiptDate] = " & typConnection.dbcConnector.Date2SQL(.ReceiptDate)
+                sSQLCommand &= ", [ReceiptedByID] = " & .ReceiptedByID
+                sSQLCommand &= ", [ReceiptNotes] = " & typConnection.dbcConnector.Str2SQL(.ReceiptNotes)
+                sSQLCommand &= ", [SubTotal] = " & .SubTotal
+                sSQLCommand &= ", [TotalExtraCharges] = " & .TotalExtraCharges
+                sSQLCommand &= ", [Tax] = " & .Tax
+                sSQLCommand &= ", [TotalAmount] = " & .TotalAmount
+                sSQLCommand &= ", [LocalSubTotal] = " & .LocalSubTotal
+                sSQLCommand &= ", [LocalTotalExtraCharges] = " & .LocalTotalExtraCharges
+                sSQLCommand &= ", [LocalTax] = " & .LocalTax
+                sSQLCommand &= ", [LocalTotalAmount] = " & .LocalTotalAmount
+                sSQLCommand &= ", [LastUpdatedByID] = " & .LastUpdatedByID
+                sSQLCommand &= ", [LastUpdated] = " & typConnection.dbcConnector.Date2SQL(.LastUpdated)
+                sSQLCommand &= ", [ChargeZoneID] = " & .ChargeZoneID
+                sSQLCommand &= ", [OverseasOrder] = " & CInt(.OverseasOrder)
+                sSQLCommand &= ", [InvoiceID] = " & .InvoiceID
+                sSQLCommand &= ", [MaxNumberUsed] = " & .MaxNumberUsed
+                sSQLCommand &= ", [ExtMovementFlag] = " & CInt(.ExtMovementFlag)
+                sSQLCommand &= ", [AuthorisedByID] = " & .AuthorisedByID
+                ' ExportedDate has no SET entry. An update never changes the stored export date,
+                ' even if the entity holds a different one.
+                sSQLCommand &= ", [CostsNotUpdated] = " & CInt(.CostsNotUpdated)
+                sSQLCommand &= ", [IncotermID] = " & .IncotermID
+                sSQLCommand &= ", [CostPort] = " & typConnection.dbcConnector.Str2SQL(.CostPort)
+                sSQLCommand &= ", [PaymentTermsID] = " & .PaymentTermsID
+                sSQLCommand &= ", [SalesOrderID] = " & .SalesOrderID
+                sSQLCommand &= ", [DateCreated] = " & typConnection.dbcConnector.Date2SQL(.DateCreated)
+                sSQLCommand &= ", [IsReCalcExchangeRate] = " & .IsReCalcExchangeRate
+                sSQLCommand &= ", [ExpectedCartons] = " & .ExpectedCartons
+                sSQLCommand &= ", [AllowReceiptByCarton] = " & CInt(.AllowReceiptByCarton)
+                sSQLCommand &= ", [TotalCartons] = " & .TotalCartons
+                ' ActualReceiptDate is changed only on a receipt save. Other updates keep whatever
+                ' is stored. Same-day and other-day handling matches the insert.
+                If ._IsReceipt Then
+                    If (.ReceiptDate.Date = Today) Then
+                        sSQLCommand &= ", [ActualReceiptDate] = GetDate() "
+                    Else
+                        sSQLCommand &= ", [ActualReceiptDate] = " & typConnection.dbcConnector.Date2SQL(clsCommonFunctions.DateEndofDay((.ReceiptDate), typConnection))
+                    End If
+                End If
+                sSQLCommand &= ", [StockReportedFlag] = " & CInt(.StockReportedFlag) 'SC-8177 / SC-7680
+
+                ' Build WHERE Clause
+                sSQLCommand &= " WHERE "
+                ' Exactly one row is targeted by its key. When no row has this ID, the statement
+                ' changes nothing and raises no error.
+                sSQLCommand &= " [ID] "
+                sSQLCommand &= " = "
+                sSQLCommand &= .ID
+            End With
+        Catch ex As Exception
+            ' Same fallback as the insert: a logging statement replaces the UPDATE, so no row is
+            ' changed with partial values.
+            sSQLCommand = "EXEC LogCriticalError '" & System.Reflection.MethodBase.GetCurrentMethod().Name & "'"
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return sSQLCommand
+    End Function
+
+    ''' <summary>
+    ''' Returns a string containing the SQL command to query PurchaseOrder table
+    ''' </summary>
+    ''' <returns>String containing the sql SELECT command</returns>
+    Public Shared Function GetSQL_PurchaseOrder(ByVal typConnection As IConnectionVars, Optional ByVal sCondition As String = "") As String
+
+        Dim sSQLCommand As String = ""
+
+        Try
+            ' Build the SELECT string
+            sSQLCommand = " SELECT "
+            ' The column list covers ActualReceiptDate and ExportedDate, which the insert and
+            ' update write only some of the time. Reading them here shows whatever is stored.
+            sSQLCommand &= "  [ID] "
+            sSQLCommand &= ", [OrderNo] "
+            sSQLCommand &= ", [BackOrderNo] "
+            sSQLCommand &= ", [PrincipalID] "
+            sSQLCommand &= ", [SupplierID] "
+            sSQLCommand &= ", [SupplierManFlag] "
+            sSQLCommand &= ", [SupplierName] "
+            sSQLCommand &= ", [SupplierAddressID] "
+            sSQLCommand &= ", [SupplierSenderReceiverID] "
+            sSQLCommand &= ", [SupplierContact] "
+            sSQLCommand &= ", [SupplierTelephone] "
+            sSQLCommand &= ", [SupplierFax] "
+            sSQLCommand &= ", [WarehouseID] "
+            sSQLCommand &= ", [ReceiverManFlag] "
+            sSQLCommand &= ", [ReceiverName] "
+            sSQLCommand &= ", [ReceiverAddressID] "
+            sSQLCommand &= ", [ReceiverContact] "
+            sSQLCommand &= ", [ReceiverTelephone] "
+            sSQLCommand &= ", [OrderDate] "
+            sSQLCommand &= ", [DateWanted] "
+            sSQLCommand &= ", [AllowEarlyFlag] "
+            sSQLCommand &= ", [AllowBackorderFlag] "
+            sSQLCommand &= ", [ShipVia] "
+            sSQLCommand &= ", [CustomerOrderID] "
+            sSQLCommand &= ", [Reference] "
+            sSQLCommand &= ", [OrderTypeID] "
+            sSQLCommand &= ", [EnteredByID] "
+            sSQLCommand &= ", [PrintedFlag] "
+            sSQLCommand &= ", [CurrencyID] "
+            sSQLCommand &= ", [BuyExchangeRate] "
+            sSQLCommand &= ", [BuyExchangeRateOrig] "
+            sSQLCommand &= ", [OrigCurrencyID] "
+            sSQLCommand &= ", [StatusID] "
+            sSQLCommand &= ", [FinancialStatusID] "
+            sSQLCommand &= ", [ETADate] "
+            sSQLCommand &= ", [Instructions] "
+            sSQLCommand &= ", [OrderNotes] "
+            sSQLCommand &= ", [DeliveryDocketNo] "
+            sSQLCommand &= ", [ReceiptDate] "
+            sSQLCommand &= ", [ReceiptedByID] "
+            sSQLCommand &= ", [ReceiptNotes] "
+            sSQLCommand &= ", [SubTotal] "
+            sSQLCommand &= ", [TotalExtraCharges] "
+            sSQLCommand &= ", [Tax] "
+            sSQLCommand &= ", [TotalAmount] "
+            sSQLCommand &= ", [LocalSubTotal] "
+            sSQLCommand &= ", [LocalTotalExtraCharges] "
+            sSQLCommand &= ", [LocalTax] "
+            sSQLCommand &= ", [LocalTotalAmount] "
+            sSQLCommand &= ", [LastUpdatedByID] "
+            sSQLCommand &= ", [LastUpdated] "
+            sSQLCommand &= ", [ChargeZoneID] "
+            sSQLCommand &= ", [OverseasOrder] "
+            sSQLCommand &= ", [InvoiceID] "
+            sSQLCommand &= ", [MaxNumberUsed] "
+            sSQLCommand &= ", [ExtMovementFlag] "
+            sSQLCommand &= ", [AuthorisedByID] "
+            sSQLCommand &= ", [ExportedDate] "
+            sSQLCommand &= ", [CostsNotUpdated] "
+            sSQLCommand &= ", [IncotermID] "
+            sSQLCommand &= ", [CostPort] "
+            sSQLCommand &= ", [PaymentTermsID] "
+            sSQLCommand &= ", [SalesOrderID] "
+            sSQLCommand &= ", [DateCreated] "
+            sSQLCommand &= ", [IsRecalcExchangeRate] "
+            sSQLCommand &= ", [ExpectedCartons] "
+            sSQLCommand &= ", [AllowReceiptByCarton] "
+            sSQLCommand &= ", [TotalCartons] "
+            sSQLCommand &= ", [ActualReceiptDate] "
+            sSQLCommand &= ", [StockReportedFlag] " 'SC-8177 / SC-7680
+            ' The trailing space lets sCondition begin directly with WHERE or ORDER BY. It is
+            ' appended as given, so it must be a complete clause. With the default empty string,
+            ' every row is returned.
+            sSQLCommand &= " FROM [PurchaseOrder] "
+            sSQLCommand &= sCondition
+        Catch ex As Exception
+            ' On failure, the returned logging statement yields no PurchaseOrder rows.
+            sSQLCommand = "EXEC LogCriticalError '" & System.Reflection.MethodBase.GetCurrentMethod().Name & "'"
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return sSQLCommand
+
+    End Function
+    ''' <summary>
+    ''' Builds a conditional change of the financial status. The row changes only while its
+    ''' FinancialStatusID still equals lExistStatusID. If the status has already moved, the
+    ''' statement affects zero rows, so the affected-row count shows whether the change happened.
+    ''' Example: ID 42, from 1 to 2, gives "UPDATE PurchaseOrder SET FinancialStatusID = 2 WHERE ID
+    ''' = 42 AND FinancialStatusID = 1".
+    ''' </summary>
+    Public Shared Function GetSQL_Update_PurchaseOrderFinStatus(ByVal lPurchaseOrderID As Int64, ByVal lStatusID As Int64, ByVal lExistStatusID As Int64, ByVal typConnection As IConnectionVars) As String
+
+        Dim sSQLCommand As String = ""
+
+        Try
+            ' Build the UPDATE string
+            sSQLCommand = "UPDATE PurchaseOrder SET FinancialStatusID = " & lStatusID
+            sSQLCommand &= " WHERE ID = " & lPurchaseOrderID
+            ' Without this test a second caller working from a stale status would overwrite a
+            ' newer one.
+            sSQLCommand &= " AND FinancialStatusID = " & lExistStatusID
+
+        Catch ex As Exception
+            ' On failure, the returned logging statement changes no status.
+            sSQLCommand = "EXEC LogCriticalError '" & System.Reflection.MethodBase.GetCurrentMethod().Name & "'"
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return sSQLCommand
+
+    End Function
+
+
+#End Region
+
+End Class

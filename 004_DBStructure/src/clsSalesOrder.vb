@@ -1,0 +1,513 @@
+Imports LANTAVIA.Enums
+Imports LANTAVIA.Entities
+Imports LANTAVIA.Interfaces
+Imports System.Reflection
+Imports CentralHandlerLibrary
+Imports System.Runtime.InteropServices
+Imports AdvancedTextBox
+Imports DBStructure.Mod_GlobalFunctions
+
+
+Partial Public Class clsSalesOrder
+    Implements iGetDetails
+
+#Region "Declarations"
+    Private Shared _typDefault As clsDefaultValueVar
+    Private Shared _lLockTypeID As Long
+    Private Shared _hstTaxRates As Hashtable
+
+#End Region
+
+
+#Region "Functions"
+    ''' <summary>
+    ''' Returns the highest line number used on the order, taking the larger of the current line
+    ''' maximum and the stored MaxNumberUsed. On an error it is reported and 0, or the line maximum
+    ''' already read, is returned.
+    ''' </summary>
+    Public Shared Function SalesOrder_MaxNumberUsed(ByVal lOrderID As Long, ByVal typConnection As IConnectionVars, Optional ByVal bWithinTxn As Boolean = False) As Integer
+        Dim iReturnValue As Integer = 0
+        Try
+            Dim strSQL As String = ""
+            Dim ds As DataSet
+            Dim iMaxUsed As Integer = 0
+            strSQL = "SELECT isnull( MAX(SOL.LineNumber), 0) "
+            strSQL &= " , ISNULL(MAX (so.MaxNumberUsed), 0) "
+            strSQL &= " FROM SalesOrderLIne SOL "
+            strSQL &= " Join SalesOrder SO on SO.ID = SOL.SalesOrderID "
+            strSQL &= " WHERE SalesOrderID = " & lOrderID
+            ds = typConnection.dbcConnector.GetDataSet(strSQL)
+            If ds.Tables(0).Rows.Count > 0 Then
+                iReturnValue = Val(ds.Tables(0).Rows(0).Item(0))
+                iMaxUsed = Val(ds.Tables(0).Rows(0).Item(1))
+            End If
+            ' The stored MaxNumberUsed is only ever raised, never lowered. For example, lines up
+            ' to 7 with 5 stored writes 7 and returns 7, while 9 stored with lines up to 7 returns
+            ' 9. Because of the join, an order with no lines gives one row of zeros and returns 0.
+            If iMaxUsed < iReturnValue Then
+                strSQL = "Update SalesOrder set MaxNumberUsed = " & iReturnValue
+                strSQL &= " WHERE ID = " & lOrderID
+                typConnection.dbcConnector.ExecSQL(strSQL)
+            Else
+                Return iMaxUsed
+            End If
+
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(MethodInfo.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return iReturnValue
+    End Function
+      ''' <summary>
+      ''' Records the order's deposit as a cash receipt. When InvoiceID is set it is allocated
+      ''' against that invoice; otherwise it goes against a pro-forma invoice. Returns False on any
+      ''' failure, and also when the invoice row is not found.
+      ''' </summary>
+      Private Shared Function SaveDeposit(typSalesOrder As cls_SalesOrder, typConnection As IConnectionVars) As Boolean
+        Try
+            Dim strInvoiceNo As String = ""
+            typSalesOrder.DepositDetails.CustomerID = typSalesOrder.CustomerID
+
+            Dim strSQL As String
+            Dim iGL_Calendar As cls_FMS_GL_Calendar
+            Dim bReturnValue As Boolean
+            Dim typMonth As cls_DebtorMonthlyMovement
+            Dim typYear As cls_YearlyMovement
+            'checking for invoice
+            If typSalesOrder.InvoiceID > 0 Then
+                strSQL = "SELECT InvoiceNo, StatusID FROM FMS_InvoiceHeader WHERE ID = " &
+                    typSalesOrder.InvoiceID
+                Dim ds As DataSet = typConnection.dbcConnector.GetDataSet(strSQL)
+                Select Case typConnection.dbcConnector.DatasetIsEmpty(ds)
+                    Case TrueFalseErrorType.Err
+                        typConnection.chlHandler.Err_Handler(
+                            MethodInfo.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
+                        Return (False)
+                    Case TrueFalseErrorType.False
+                        strInvoiceNo = ds.Tables(0).Rows(0).Item("InvoiceNo")
+                        typSalesOrder.DepositDetails.PaymentReference = strInvoiceNo
+
+                        ' Only an invoice whose status matches this parameter is committed and has
+                        ' deposits allocated before the receipt is built. That step runs in its
+                        ' own ExecTransaction call, ahead of the receipt.
+                        If ds.Tables(0).Rows(0).Item("StatusID") = clsParamVar.GetID(typConnection,
+                                                                      "INVOICE_STATUS", 0, ReturnTypes.ID, False) Then
+                            'the invoice needs to be committed before a cash allocation can take place
+                            Dim typInvoiceUpdate As cls_InvoiceUpdate
+                            typInvoiceUpdate = clsInvoiceUpdate.GetInvoiceUpdateFromInvoice(typSalesOrder.InvoiceID, typConnection, Nothing, False)
+                            'save
+                            strSQL = clsInvoiceUpdate.GetSQL_Save_InvoiceUpdate(typInvoiceUpdate, typConnection, False)
+                            bReturnValue = strSQL <> ""
+                            If bReturnValue Then
+                                bReturnValue = typConnection.dbcConnector.ExecTransaction(strSQL)
+                            End If
+                            If bReturnValue Then
+                                bReturnValue = clsInvoiceUpdate.AllocateDepositsToInvoice(typInvoiceUpdate, typConnection)
+                            End If
+                            If Not bReturnValue Then
+                                Return (False)
+                            End If
+                        End If
+
+                        Dim typTransaction As cls_DebtorTransaction
+                        typTransaction = clsDebtorTransaction.GetDebtorTransaction(clsParamVar.GetID(typConnection, "DOCUMENT_REF_TYPE", 1, ReturnTypes.ID, False), typSalesOrder.InvoiceID,
+                                                                                   typSalesOrder.DepositDetails.ReceiptDate, typConnection)
+                        Dim dtDueDate As Date = typTransaction.DueDate
+                        Dim decClosingBal As Decimal = typTransaction.ClosingBalanceAmount
+
+
+                        typSalesOrder.DepositDetails.Details = New cls_FMS_CashReceiptsLines() {New cls_FMS_CashReceiptsLines}
+                        typSalesOrder.DepositDetails.Details(0).DocRefID = typSalesOrder.InvoiceID
+                        typSalesOrder.DepositDetails.Details(0).DocRefTypeID =
+                           clsParamVar.GetID(typConnection, "DOCUMENT_REF_TYPE", 1, ReturnTypes.ID, False)
+                        typSalesOrder.DepositDetails.Details(0).AmountPaid = typSalesOrder.DepositDetails.TotalAmount
+
+                        ' do not book this to the document
+                        typSalesOrder.DepositDetails.Details(0)._OriginalAmount = typSalesOrder.TotalAmount
+                        typSalesOrder.DepositDetails.Details(0)._OpeningBalance = decClosingBal
+                        typSalesOrder.DepositDetails.Details(0)._OriginalDate = typSalesOrder.InvoiceDate
+                        typSalesOrder.DepositDetails.Details(0)._DueDate = dtDueDate
+                        ' The receipt line's closing balance is the debtor balance less this
+                        ' deposit. For example, 1000.00 open with a 250.00 deposit gives 750.00.
+                        typSalesOrder.DepositDetails.Details(0)._ClosingBalance = CDec(decClosingBal) - typSalesOrder.DepositDetails.TotalAmount
+                        typSalesOrder.DepositDetails.Details(0)._DebtorID = typSalesOrder.CustomerID
+                        ' The whole deposit is placed on the single invoice line, so no
+                        ' unallocated cash is carried.
+                        typSalesOrder.DepositDetails.UnAllocatedCash = Nothing
+
+                    Case TrueFalseErrorType.True
+                        Return (False)
+                End Select
+            Else
+                'otherwise it's a proforma invoice
+                Dim typInvoice As New clsInvoiceHeader
+                ' A pro-forma number is reserved only when the order has none yet. If the
+                ' reservation fails, the deposit is not saved.
+                If typSalesOrder.ProFormaInvoiceID = 0 AndAlso
+                    Not clsPreInvoice_SalesOrder.ReserveProFormaInvoiceNumber(typSalesOrder, typConnection, True) Then
+                    Return (False)
+                End If
+
+                typInvoice.GetDetails(typSalesOrder.ProFormaInvoiceID, strInvoiceNo, "", "", "", eSearchField.ID, typConnection.chlHandler)
+                typSalesOrder.DepositDetails.ProFormaInvoiceID = typSalesOrder.ProFormaInvoiceID
+                typSalesOrder.DepositDetails.PaymentReference = strInvoiceNo
+
+
+            End If
+
+            strSQL = clsCashReceipt.GetSQL_InsertCashReceipt(typSalesOrder.DepositDetails, True, typSalesOrder.DepositDetails.GLPeriodID, typConnection, False)
+
+            iGL_Calendar = New cls_FMS_GL_Calendar
+            ' Without an open debtors GL period for the receipt date, nothing is executed, because
+            ' the receipt SQL has only been built at this point.
+            If Not clsGL_CalendarFunction.GetGLPeriodID(typSalesOrder.DepositDetails.ReceiptDate, iGL_Calendar, True, typConnection, eGLPeriodStatusField.Debtors) Then
+                Return (False)
+            End If
+
+            ' The deposit is posted negated as cash receipts. For example, 250.00 reduces the
+            ' monthly and yearly movement by 250.00.
+            typMonth = clsDebtorMonthlyMovement.GetUpdateMonthlyMovementAmount(typSalesOrder.CustomerID, iGL_Calendar.ID, typSalesOrder.DepositDetails.TotalAmount * -1, eDebtorUpdateMovementTypes.CashReceipts, typConnection, typSalesOrder.CurrencyID)
+            typYear = clsDebtorYearlyMovement.GetUpdateYearlyMovementAmount(typSalesOrder.CustomerID, iGL_Calendar.ID, typSalesOrder.DepositDetails.TotalAmount * -1, eDebtorUpdateMovementTypes.CashReceipts, typConnection, typSalesOrder.CurrencyID)
+
+            strSQL &= clsDebtorMonthlyMovement.GetSQL_Save_MonthlyMovement(typMonth, typConnection) & vbNewLine & vbNewLine
+
+            strSQL &= clsDebtorYearlyMovement.GetSQL_Save_YearlyMovement(typYear, True, typConnection) & vbNewLine & vbNewLine
+
+            ' The receipt and both movement updates are sent together in one ExecTransaction call.
+            bReturnValue = typConnection.dbcConnector.ExecTransaction(strSQL)
+            Return (bReturnValue)
+
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(MethodInfo.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+            Return (False)
+
+        End Try
+
+    End Function
+    ''' <summary>
+    ''' Turns a forecast order into a quote. The status change, the removal of commitments and their
+    ''' reapplication are committed together or rolled back together.
+    ''' </summary>
+    Public Shared Function ConfirmForecast(ByVal lSalesOrderID As Long, ByVal typConnection As IConnectionVars) As Boolean
+        Try
+            Dim typSalesOrder As cls_SalesOrder
+            Dim strSQL As String
+            Dim bReturnValue As Boolean
+            Dim strLockUser As String = ""
+
+            typSalesOrder = GetSalesOrder(lSalesOrderID, typConnection, True) 'confirm 
+
+            typSalesOrder.SalesOrderLines = clsSalesOrderLine.GetSalesOrderLines(lSalesOrderID, typConnection, False)
+
+            ' Only forecast orders can become quotes.
+            If typSalesOrder.OperationalStatusID <> clsSalesOrderPhysicalStatusVariables.GetStatusID(eSalesOrdPhysicalStatus.Forecast, typConnection) Then
+                typConnection.chlHandler.MLMsg_Handler("clsSalesOrder_8", MsgBoxStyle.Exclamation)
+                Return (False)
+            End If
+
+            ' have tried to take a lock out but could not because someone else has one out
+            If clsRecordLock.CheckLock(_lLockTypeID, lSalesOrderID, False, typConnection, strLockUser, "", 0) <> TrueFalseErrorType.False Then
+                typConnection.chlHandler.MLMsg_Handler("stdRecordLocked", MsgBoxStyle.Exclamation)
+                Return (False)
+            End If
+
+            bReturnValue = typConnection.dbcConnector.BeginTransaction
+
+            strSQL = "UPDATE SalesOrder SET OperationalStatusID = " &
+                clsSalesOrderPhysicalStatusVariables.GetStatusID(eSalesOrdPhysicalStatus.Quote, typConnection)
+            strSQL &= " WHERE ID = " & lSalesOrderID
+
+            If bReturnValue Then
+                bReturnValue = typConnection.dbcConnector.ExecTransaction(strSQL)
+            End If
+
+            'remove any commitments
+            If bReturnValue Then
+                ' The rollback of commitments must run while typSalesOrder still holds the
+                ' forecast status, because that status is passed in here; the in-memory status is
+                ' switched to quote only afterwards, so ReApplyCommittments rebuilds them under
+                ' the quote status.
+                strSQL = clsSalesOrderLine.GetSQL_RollbackCommitments(lSalesOrderID, 0, typSalesOrder.OperationalStatusID, typConnection, True, False)
+                bReturnValue = typConnection.dbcConnector.ExecTransaction(strSQL)
+            End If
+
+            ' This must stay between the rollback and ReApplyCommittments; moving it earlier would
+            ' roll back under the quote status.
+            typSalesOrder.OperationalStatusID = clsSalesOrderPhysicalStatusVariables.GetStatusID(eSalesOrdPhysicalStatus.Quote, typConnection)
+
+            If bReturnValue Then
+                bReturnValue = ReApplyCommittments(typSalesOrder, False, typConnection)
+            End If
+
+            If bReturnValue Then
+                bReturnValue = typConnection.dbcConnector.CommitTransaction()
+            End If
+
+            If Not bReturnValue Then
+                typConnection.dbcConnector.RollbackTransaction()
+                typConnection.chlHandler.Err_Handler(MethodInfo.GetCurrentMethod().Name, _
+                                                   typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                typConnection.dbcConnector.ClearErrorException()
+            Else
+                ' Master batches are changed only after a successful commit and outside that
+                ' transaction, so a failure here still leaves the order as a quote.
+                bReturnValue = clsSalesOrderMakeProduct.ChangeStatusOfAssocMasterBatches(typSalesOrder, True, typConnection)
+            End If
+            Return (bReturnValue)
+
+        Catch ex As Exception
+            typConnection.dbcConnector.RollbackTransaction()
+            typConnection.chlHandler.Err_Handler(MethodInfo.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+            Return (False)
+        End Try
+    End Function
+    ''' <summary>
+    ''' Returns the new back order's number, or an empty string if an exception occurred.
+    ''' </summary>
+    Public Shared Function CreateBackOrder(typSalesOrder As cls_SalesOrder, typConnection As IConnectionVars) As String
+        Dim strSalesOrderNo As String = ""
+        Try
+            strSalesOrderNo = InsertSalesOrder(PopulateBackOrder(typSalesOrder, typConnection), False, False, False, True, typConnection, False)
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(MethodInfo.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return (strSalesOrderNo)
+    End Function
+    ''' <summary>
+    ''' Builds an unsaved clone of the order as a quote that holds only the undelivered quantities,
+    ''' with fresh totals and no invoice, print or despatch links.
+    ''' </summary>
+    Private Shared Function PopulateBackOrder(typSalesOrder As cls_SalesOrder, typConnection As IConnectionVars) As cls_SalesOrder
+        Dim typReturnValue As cls_SalesOrder = New cls_SalesOrder()
+        Try
+            If _typDefault Is Nothing Then
+                _typDefault = New clsDefaultValueVar(typConnection, "SALES_ORDER")
+            End If
+            Dim iTaxDecimals As Integer = Val(_typDefault.GetValue("TAX_DECIMALS", EnumReturnValue.Value))
+            ' An unset or zero TAX_DECIMALS falls back to 2 decimal places.
+            If iTaxDecimals = 0 Then
+                iTaxDecimals = 2
+            End If
+
+            typReturnValue = typSalesOrder.Clone
+            Dim dBackOrder As Double
+            Dim sBackorderNo As String
+
+            ' An empty back order number counts as 0, so the first back order is "01" and "03"
+            ' becomes "04". From 100 upwards the number has three digits.
+            dBackOrder = Val(typReturnValue.BackOrderNo) + 1
+            sBackorderNo = dBackOrder.ToString("00")
+            typReturnValue._CreateBackOrder = False
+            typReturnValue.BackOrderNo = sBackorderNo
+            typReturnValue.OperationalStatusID = clsSalesOrderPhysicalStatusVariables.GetStatusID(eSalesOrdPhysicalStatus.Quote, typConnection)
+            ' The back order is non-financial when it is asked for or when the source order is
+            ' already non-financial; otherwise it is marked back-ordered.
+            If typSalesOrder._BackOrdersNonFinancial Or typSalesOrder.FinancialStatusID = clsSalesOrderFinancialStatusVariables.GetStatusID(eSalesOrdFinancialStatus.NonFinancial, typConnection) Then
+                typReturnValue.FinancialStatusID = clsSalesOrderFinancialStatusVariables.GetStatusID(eSalesOrdFinancialStatus.NonFinancial, typConnection)
+
+            Else
+                typReturnValue.FinancialStatusID = clsSalesOrderFinancialStatusVariables.GetStatusID(eSalesOrdFinancialStatus.Backordered, typConnection)
+            End If
+
+            typReturnValue.OrderPrinted = 0
+            typReturnValue.DespatchDockedPrinted = 0
+            typReturnValue.ConsignmentReference = ""
+            typReturnValue.LastUpdated = Now
+            typReturnValue.DespatchDate = Nothing
+            typReturnValue.InvoiceDate = Nothing
+            typReturnValue.SubTotal = 0.0#
+            typReturnValue.TotalAmount = 0.0#
+            typReturnValue.TotalExtraCharges = 0.0#
+            typReturnValue.Tax = 0.0#
+            typReturnValue.InvoiceID = 0
+            typReturnValue.ProFormaInvoiceID = 0
+            ' Totals and extra charges are cleared so that the totals are built only from the
+            ' back-order lines added below.
+            typReturnValue.SalesOrderExtraCharges = New cls_SalesOrderExtraCharge() {}
+
+            Dim typLines(-1) As cls_SalesOrderLine
+            Dim i As Integer
+            Dim iBackOrderLine As Integer
+            Dim typLine As cls_SalesOrderLine
+            Dim decQty As Decimal
+            Dim decUnitPrice As Decimal
+            Dim decExtension As Decimal
+            Dim decDiscount As Decimal
+            Dim decDiscPercentage As Decimal
+            Dim decTax As Decimal
+            Dim decTaxRate As Decimal
+
+            typReturnValue.PackageLines.Clear()
+            For i = 0 To typReturnValue.SalesOrderLines.Length - 1
+                With typReturnValue.SalesOrderLines(i)
+                    'add a backorder line and insert into new sales order
+                    If .BackOrderQty > 0 And (Not ._IsDeleted) And .PromotionPriceID = 0 Then
+                        iBackOrderLine = typLines.Length
+                        typLine = New cls_SalesOrderLine()
+                        ' Back-order lines are renumbered 1, 2, 3 and so on, unless
+                        ' DONT_RENUMBER_BACKORDER_LINES is Yes, in which case the original numbers
+                        ' are kept.
+                        If Not _typDefault.GetValue_DefaultValue("DONT_RENUMBER_BACKORDER_LINES") = clsYesNoVar.Yes(typConnection) Then
+                            typLine.LineNumber = iBackOrderLine + 1
+                        Else
+                            typLine.LineNumber = .LineNumber
+                        End If
+                        typLine.LineTypeID = .LineTypeID
+                        typLine.ProductID = .ProductID
+                        typLine.ProductUOMID = .ProductUOMID
+                        typLine.QtyOrdered = .BackOrderQty
+                        ' Stock quantities are in the stock unit. For example, 3 outstanding at a
+                        ' conversion of 12 gives 36.
+                        typLine.SOHQtyOrdered = .BackOrderQty * ._UOMConvQty
+                        typLine.SOHQuantity = .BackOrderQty * ._UOMConvQty
+                        typLine._UOMConvQty = ._UOMConvQty
+                        typLine.LineCompleted = 0
+                        clsProdAltUOM.GetProdAltUOM(.ProductUOMID, typConnection)
+                        typLine.UnitCost = .UnitCost
+                        typLine.ManualCost = .ManualCost
+                        typLine.ManualPrice = .ManualPrice
+                        typLine.NonInventory = .NonInventory
+                        ' Non-financial back orders carry zero price and excise, so their lines
+                        ' total zero apart from any later promotion pricing.
+                        If typSalesOrder._BackOrdersNonFinancial Then
+                            typLine.UnitPrice = 0
+                            typLine.ExciseRate = 0
+
+                        Else
+                            typLine.UnitPrice = .UnitPrice
+                            typLine.UnitPriceInclTax = .UnitPriceInclTax
+                            typLine.ExciseRate = .ExciseRate
+                            typLine.SystemPrice = .SystemPrice
+                        End If
+
+                        typLine.ExciseID = .ExciseID
+                        typLine.ExciseUnit = .ExciseUnit
+                        typLine.TaxID = .TaxID
+                        typLine.TaxRate = .TaxRate
+                        typLine.DiscPercentage = .DiscPercentage
+                        ' A back order of a back order still points at the first order's line, so
+                        ' every follow-on line traces to the same source.
+                        If .OrigSalesOrderLineID = 0 Then   'if the original sales order line ID is zero, set it to the sales order line ID of the ORIGINAL sales order record
+                            typLine.OrigSalesOrderLineID = .ID
+                        Else                                'otherwise set the original sales order line ID to the orig. sales order lineID of the original document
+                            typLine.OrigSalesOrderLineID = .OrigSalesOrderLineID
+                        End If
+                        typLine._ProductGroupID = ._ProductGroupID
+                        typLine._ParamUOMID = ._ParamUOMID
+                        typLine._TraceabilityID = ._TraceabilityID
+                        typLine.ExternalConsignmentReference = .ExternalConsignmentReference
+                        'calculate values
+                        decQty = typLine.QtyOrdered
+                        decUnitPrice = typLine.UnitPrice
+                        decExtension = gcmlFunction.RoundNumber(decQty * decUnitPrice, -1)
+                        decDiscount = 0
+                        decDiscPercentage = .DiscPercentage
+                        If Not decDiscPercentage = 0 Then
+                            decDiscPercentage = decDiscPercentage / 100
+                            decDiscount = gcmlFunction.RoundNumber(decExtension * decDiscPercentage, -1)
+                            decExtension = gcmlFunction.RoundNumber(decExtension - decDiscount, -1)
+                        End If
+                        ' Tax rates are cached per TaxID in the shared table, and a cached rate is
+                        ' reused without asking the parameters again.
+                        If _hstTaxRates(.TaxID) Is Nothing Then
+                            decTaxRate = typConnection.prmParameters.GetParamID("TAX", SearchParam_Types.ID_CODE_FIELDS, .TaxID, SearchParam_SortByTypes.VALUE)
+                            _hstTaxRates(.TaxID) = decTaxRate
+                        Else
+                            decTaxRate = _hstTaxRates(.TaxID)
+                        End If
+
+                        decTax = gcmlFunction.RoundNumber(decExtension * (decTaxRate / 100), iTaxDecimals)
+                        'update document totals
+                        typReturnValue.SubTotal += decExtension
+                        typReturnValue.Tax += decTax
+                        typReturnValue.TotalAmount += decTax + decExtension
+                        'populate new order line values
+                        typLine.Tax = decTax
+                        typLine.LineExtension = decExtension
+                        typLine.DiscountAmount = decDiscount
+                        typLine.LineTotal = gcmlFunction.RoundNumber(decExtension + decTax, -1)
+                        typLine.Comment = .Comment
+                        typLine.Tint = .Tint
+                        typLine.WarehouseID = .WarehouseID
+                        typLine.DespatchDate = .DespatchDate
+                        ReDim Preserve typLines(iBackOrderLine)
+                        typLines(iBackOrderLine) = typLine
+                    End If
+                End With
+            Next
+            typReturnValue.SalesOrderLines = typLines
+            If typSalesOrder._UsePromotionPricing Then
+                CalculatePromotionPrices(typReturnValue, typConnection)
+            End If
+
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(MethodInfo.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return (typReturnValue)
+    End Function
+    ''' <summary>
+    ''' Recalculates a line's extension, discount, tax and total, using the shipped quantity when
+    ''' despatching and the ordered quantity otherwise. For example, 10 × 12.50 = 125.00; a 10%
+    ''' discount of 12.50 leaves 112.50; tax at 15% gives 16.875, which rounds to 16.88; the line
+    ''' total is 129.38.
+    ''' </summary>
+    Public Shared Sub CalculateOrderLine(typLine As cls_SalesOrderLine, ByVal bIsDespatching As Boolean, ByVal typConnection As IConnectionVars)
+        Dim decTaxAmount As Decimal
+        Dim decExtension As Decimal
+        Dim decUnitPrice As Decimal
+        Dim decQty As Decimal
+        Dim decDiscount As Decimal
+        Try
+            If bIsDespatching Then
+                decQty = typLine.QtyShipped
+            Else
+                decQty = typLine.QtyOrdered
+            End If
+
+            ' The shared defaults are loaded once, on first use, by whichever method needs them
+            ' first.
+            If _typDefault Is Nothing Then
+                _typDefault = New clsDefaultValueVar(typConnection, "SALES_ORDER")
+            End If
+            Dim decDiscPercentage As Decimal
+            Dim iTaxDecimals As Integer = Val(_typDefault.GetValue("TAX_DECIMALS", EnumReturnValue.Value))
+            If iTaxDecimals = 0 Then
+                iTaxDecimals = 2
+            End If
+
+            decUnitPrice = typLine.UnitPrice
+            decExtension = gcmlFunction.RoundNumber(decQty * decUnitPrice, -1)
+            decDiscPercentage = typLine.DiscPercentage
+            ' With no discount percentage, DiscountAmount stays 0 and the extension is left
+            ' undiscounted.
+            If Not decDiscPercentage = 0 Then
+                decDiscPercentage = decDiscPercentage / 100
+                decDiscount = gcmlFunction.RoundNumber(decExtension * decDiscPercentage, -1)
+                decExtension = gcmlFunction.RoundNumber(decExtension - decDiscount, -1)
+            End If
+            Dim decTaxRate As Decimal
+            If _hstTaxRates(typLine.TaxID) Is Nothing Then
+                decTaxRate = typConnection.prmParameters.GetParamID("TAX", SearchParam_Types.ID_CODE_FIELDS, typLine.TaxID, SearchParam_SortByTypes.VALUE)
+                _hstTaxRates(typLine.TaxID) = decTaxRate
+            Else
+                decTaxRate = _hstTaxRates(typLine.TaxID)
+            End If
+
+            ' Only the tax is rounded to the configured tax decimals; the extension, discount and
+            ' total use the other rounding.
+            decTaxAmount = gcmlFunction.RoundNumber(decExtension * (decTaxRate / 100), iTaxDecimals)
+
+
+            typLine.Tax = decTaxAmount
+            typLine.LineExtension = decExtension
+            typLine.DiscountAmount = decDiscount
+            typLine.LineTotal = gcmlFunction.RoundNumber(decExtension + decTaxAmount, -1)
+
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(MethodInfo.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+    End Sub
+
+#End Region
+
+
+End Class

@@ -1,0 +1,358 @@
+Imports LANTAVIA.Entities
+Imports LANTAVIA.Enums
+Imports LANTAVIA.Interfaces
+
+Partial Public Class clsStockOrder
+    Implements AdvancedTextBox.iGetDetails
+
+    Private Shared _lCancelledOpStatusID As Long
+    Private Shared _lReceiptedOpStatusID As Long
+    Private Shared _lCancelledFinStatusID As Long
+    Private Shared _lLockTypeID As Long
+
+    Private Shared _typStockOrderDefaults As clsDefaultValueVar
+#Region "Get Data Methods"
+    ''' <summary>
+    ''' Builds one cls_StockOrder per row of the first table. A result of -1 from DatasetIsEmpty is
+    ''' reported as an error. Any result other than -1 or 0 leaves the list empty. If an exception
+    ''' occurs partway, the orders built so far are still returned.
+    ''' </summary>
+    Public Shared Function Populate_StockOrderList(dtsDataset As DataSet, typConnection As LANTAVIA.Interfaces.IConnectionVars, Optional bHeaderOnly As Boolean = False) As List(Of cls_StockOrder)
+        Dim typStockOrderList As New List(Of cls_StockOrder)
+        Try
+            Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
+                Case -1
+                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
+                Case 0
+                    For Each row As DataRow In dtsDataset.Tables(0).Rows
+                        Dim typStockOrder As New cls_StockOrder
+                        typStockOrder.ID = CLng(row.Item("ID"))
+                        typStockOrder.OrderNo = row.Item("OrderNo").ToString
+                        typStockOrder.BackOrderNo = row.Item("BackOrderNo").ToString
+                        typStockOrder.PrincipalID = CLng(row.Item("PrincipalID"))
+                        typStockOrder.PrincipalManFlag = CType(CInt(row.Item("PrincipalManFlag")), YesNoType)
+                        typStockOrder.PrincipalSenderID = CLng(row.Item("PrincipalSenderID"))
+                        typStockOrder.PrincipalName = CStr(row.Item("PrincipalName").ToString)
+                        typStockOrder.PrincipalAddressID = CLng(row.Item("PrincipalAddressID"))
+                        typStockOrder.PrincipalContact = CStr(row.Item("PrincipalContact").ToString)
+                        typStockOrder.PrincipalTelephone = CStr(row.Item("PrincipalTelephone").ToString)
+                        typStockOrder.PrincipalFax = CStr(row.Item("PrincipalFax").ToString)
+                        typStockOrder.SupplierID = CLng(row.Item("SupplierID"))
+                        typStockOrder.SupplierManFlag = CType(CInt(row.Item("SupplierManFlag")), YesNoType)
+                        typStockOrder.SupplierName = row.Item("SupplierName").ToString
+                        typStockOrder.SupplierAddressID = CLng(row.Item("SupplierAddressID"))
+                        typStockOrder.SupplierContact = row.Item("SupplierContact").ToString
+                        typStockOrder.SupplierTelephone = row.Item("SupplierTelephone").ToString
+                        typStockOrder.SupplierFax = row.Item("SupplierFax").ToString
+                        typStockOrder.WarehouseID = CLng(row.Item("WarehouseID"))
+                        typStockOrder.ReceiverManFlag = CType(CInt(row.Item("ReceiverManFlag")), YesNoType)
+                        typStockOrder.ReceiverName = row.Item("ReceiverName").ToString
+                        typStockOrder.ReceiverAddressID = CLng(row.Item("ReceiverAddressID"))
+                        typStockOrder.ReceiverContact = row.Item("ReceiverContact").ToString
+                        typStockOrder.ReceiverTelephone = row.Item("ReceiverTelephone").ToString
+                        ' A DBNull date leaves the property at whatever the new object already
+                        ' holds.
+                        If Not IsDBNull(row("OrderDate")) Then typStockOrder.OrderDate = CDate(row.Item("OrderDate"))
+                        If Not IsDBNull(row("DateWanted")) Then typStockOrder.DateWanted = CDate(row.Item("DateWanted"))
+                        typStockOrder.AllowEarlyFlag = CType(CInt(row.Item("AllowEarlyFlag")), YesNoType)
+                        typStockOrder.AllowPartialFlag = CType(CInt(row.Item("AllowPartialFlag")), YesNoType)
+                        typStockOrder.ShipVia = row.Item("ShipVia").ToString
+                        typStockOrder.CustomerOrderID = CLng(row.Item("CustomerOrderID"))
+                        typStockOrder.Reference = row.Item("Reference").ToString
+                        typStockOrder.OrderTypeID = CLng(row.Item("OrderTypeID"))
+                        typStockOrder.EnteredByID = CLng(row.Item("EnteredByID"))
+                        typStockOrder.PrintedFlag = CType(CInt(row.Item("PrintedFlag")), YesNoType)
+                        typStockOrder.CurrencyID = CLng(row.Item("CurrencyID"))
+                        typStockOrder.BuyExchangeRate = CDbl(row.Item("BuyExchangeRate"))
+                        typStockOrder.SellExchangeRate = CDbl(row.Item("SellExchangeRate"))
+                        typStockOrder.StatusID = CLng(row.Item("StatusID"))
+                        typStockOrder.FinancialStatusID = CLng(row.Item("FinancialStatusID"))
+                        If Not IsDBNull(row("ETADate")) Then typStockOrder.ETADate = CDate(row.Item("ETADate"))
+                        typStockOrder.Instructions = row.Item("Instructions").ToString
+                        typStockOrder.OrderNotes = row.Item("OrderNotes").ToString
+                        typStockOrder.DeliveryDocketNo = row.Item("DeliveryDocketNo").ToString
+                        If Not IsDBNull(row("ReceiptDate")) Then typStockOrder.ReceiptDate = CDate(row.Item("ReceiptDate"))
+                        typStockOrder.ReceiptedByID = CLng(row.Item("ReceiptedByID"))
+                        typStockOrder.ReceiptNotes = row.Item("ReceiptNotes").ToString
+                        typStockOrder.SubTotal = CDbl(row.Item("SubTotal"))
+                        typStockOrder.TotalExtraCharges = CDbl(row.Item("TotalExtraCharges"))
+                        typStockOrder.Tax = CDbl(row.Item("Tax"))
+                        typStockOrder.TotalAmount = CDbl(row.Item("TotalAmount"))
+                        If Not IsDBNull(row("LastUpdated")) Then typStockOrder.LastUpdated = CDate(row.Item("LastUpdated"))
+                        ' Val turns an empty or DBNull value into 0, where CLng would throw on
+                        ' DBNull.
+                        typStockOrder.LastUserID = CType(Val(row.Item("LastUserID").ToString), Long)
+                        typStockOrder.WebUserID = CType(Val(row.Item("WebUserID").ToString), Long)
+                        If Not IsDBNull(row("DateEntered")) Then typStockOrder.DateEntered = CDate(row.Item("DateEntered"))
+                        typStockOrder.ChargeZoneID = CLng(row.Item("ChargeZoneID"))
+                        typStockOrder.OverseasOrder = CType(CInt(row.Item("OverseasOrder")), YesNoType)
+                        typStockOrder.AssignedToID = CLng(row.Item("AssignedToID"))
+                        typStockOrder.ImportedFlag = CType(CInt(row.Item("ImportedFlag")), YesNoType)
+                        typStockOrder.SupplierInvoiceNo = row.Item("SupplierInvoiceNo").ToString
+                        typStockOrder.JobReference = row.Item("JobReference").ToString
+                        typStockOrder.RequiresPickup = CType(CInt(row.Item("RequiresPickup")), YesNoType)
+                        typStockOrder.ConsignmentID = CLng(row.Item("ConsignmentID"))
+                        typStockOrder.CustomerReference = row.Item("CustomerReference").ToString
+                        typStockOrder.ChargeTypeID = CLng(row.Item("ChargeTypeID"))
+                        typStockOrder.AllItemsScanned = CType(CInt(row.Item("AllItemsScanned")), YesNoType)
+                        typStockOrder.CustomerDocRef = row.Item("CustomerDocRef").ToString
+                        typStockOrder.IsStockReturn = CType(CInt(row.Item("IsStockReturn")), YesNoType)
+                        typStockOrder.ReleaseForReceipt = CType(CInt(row.Item("ReleaseForReceipt")), YesNoType)
+                        typStockOrder.PickupNotificationSent = CType(CInt(row.Item("PickupNotificationSent")), YesNoType)
+                        typStockOrder.ExternalOrderType = row.Item("ExternalOrderType").ToString
+                        If Not IsDBNull(row("EDIResponsePrincipalWH")) Then typStockOrder.PrincipalWHCode = row.Item("EDIResponsePrincipalWH").ToString
+                        If Not IsDBNull(row("PickupDate")) Then typStockOrder.PickupDate = CDate(row.Item("PickupDate"))
+                        typStockOrder.ExternalInvoiceStatus = row.Item("ExternalInvoiceStatus").ToString
+                        typStockOrder.HaveEmailedFlag = CType(CInt(row.Item("HaveEmailedFlag")), YesNoType)
+                        typStockOrder.UserDefined1 = row.Item("UserDefined1").ToString
+                        typStockOrder.UserDefined2 = row.Item("UserDefined2").ToString
+                        typStockOrder.UserDefined3 = row.Item("UserDefined3").ToString
+                        typStockOrder.IsTransfer = CType(CInt(row.Item("IsTransfer")), YesNoType)
+                        typStockOrder.GradeID = CLng(row.Item("GradeID"))
+                        ' Keeps the status as loaded, apart from StatusID, which callers can
+                        ' change before saving.
+                        typStockOrder._OrigStatusID = typStockOrder.StatusID
+                        ' Header-only loads skip the customer, warehouse, address and line queries
+                        ' that each order otherwise costs.
+                        If Not bHeaderOnly Then
+                            PopulateCustomer(typStockOrder, typConnection)
+                            PopulateWarehouse(typStockOrder, typConnection)
+                            clsAddress.GetAddress(typConnection, typStockOrder.PrincipalAddressID, typStockOrder.PrincipalAddress)
+                            clsAddress.GetAddress(typConnection, typStockOrder.ReceiverAddressID, typStockOrder.ReceiverAddress)
+                            clsStockOrderLine.PopulateLines(typStockOrder, typConnection, True)
+                        End If
+                        typStockOrderList.Add(typStockOrder)
+                    Next
+            End Select
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return typStockOrderList
+    End Function
+
+    Public Shared Function GetStockOrder(lStockOrderID As Long, typConnection As LANTAVIA.Interfaces.IConnectionVars, Optional bHeaderOnly As Boolean = False) As cls_StockOrder
+        Dim typStockOrder As New cls_StockOrder
+        Try
+            typStockOrder = GetStockOrder(" WHERE [ID] = " & lStockOrderID, typConnection, bHeaderOnly)
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return typStockOrder
+    End Function
+
+    ''' <summary>
+    ''' sSearchClause is appended to the SQL as raw text, so it must carry its own WHERE, as the
+    ''' overload above does.
+    ''' </summary>
+    Public Shared Function GetStockOrder(sSearchClause As String, typConnection As LANTAVIA.Interfaces.IConnectionVars, Optional bHeaderOnly As Boolean = False) As cls_StockOrder
+        Dim typStockOrder As New cls_StockOrder
+        Try
+            Dim sSQL As String = ""
+            sSQL = GetSQL_StockOrder(typConnection, sSearchClause)
+            Dim dtsDataset As DataSet
+            dtsDataset = typConnection.dbcConnector.GetDataSet(sSQL)
+            Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
+                Case -1
+                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
+                Case 0
+                    ' Only the first row is used, and further matches are ignored. When nothing
+                    ' matches, the blank order created above is returned rather than Nothing.
+                    typStockOrder = clsStockOrder.Populate_StockOrderList(dtsDataset, typConnection, bHeaderOnly)(0)
+            End Select
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return typStockOrder
+    End Function
+    Public Shared Function GetStockOrderList(sSearchClause As String, typConnection As LANTAVIA.Interfaces.IConnectionVars, Optional bHeaderOnly As Boolean = False) As List(Of cls_StockOrder)
+        Dim typStockOrderList As New List(Of cls_StockOrder)
+        Try
+            Dim sSQL As String
+            sSQL = GetSQL_StockOrder(typConnection, sSearchClause)
+            Dim dtsDataset As DataSet
+            dtsDataset = typConnection.dbcConnector.GetDataSet(sSQL)
+            typStockOrderList = Populate_StockOrderList(dtsDataset, typConnection, bHeaderOnly)
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return typStockOrderList
+    End Function
+
+    Public Shared Sub PopulateWarehouse(ByRef typStockOrder As LANTAVIA.Entities.cls_StockOrder, typConnection As LANTAVIA.Interfaces.IConnectionVars)
+        Try
+            Dim sSQL As String = ""
+            ' Reset first, so an empty or failed lookup leaves the flag False before the
+            ' principal-level check below.
+            typStockOrder._WarehouseInStocktake = False
+            sSQL = "SELECT InStocktake, ParentWarehouseID, AutoCreateCrossDockOrders FROM WMS_Warehouse WHERE ID = " &
+                typStockOrder.WarehouseID
+            Dim dtsDataset As DataSet
+            dtsDataset = typConnection.dbcConnector.GetDataSet(sSQL)
+            Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
+                Case -1
+                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
+                Case 0
+                    If dtsDataset.Tables(0).Rows(0).Item("InStocktake") = YesNoType.Yes Then typStockOrder._WarehouseInStocktake = True
+                    typStockOrder._ParentWarehouseID = CLng(dtsDataset.Tables(0).Rows(0).Item("ParentWarehouseID"))
+                    typStockOrder._WarehouseCreateCrossDockOrders = (dtsDataset.Tables(0).Rows(0).Item("AutoCreateCrossDockOrders") = YesNoType.Yes)
+            End Select
+            ' A warehouse not itself in stocktake still counts as in stocktake when this warehouse
+            ' and principal pair is.
+            If Not typStockOrder._WarehouseInStocktake Then
+                typStockOrder._WarehouseInStocktake = clsStocktake.WarehousePrincipal_InStockTake(typStockOrder.WarehouseID, typStockOrder.PrincipalID, typConnection)
+            End If
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+    End Sub
+
+    Public Shared Sub PopulateCustomer(ByRef typStockOrder As cls_StockOrder, typConnection As LANTAVIA.Interfaces.IConnectionVars)
+        Try
+            Dim typWMSPrincipal As cls_WMS_Principal
+            typWMSPrincipal = clsPrincipal.GetPrincipal(typConnection, typStockOrder.PrincipalID, False)
+            typStockOrder._DebtorID = typWMSPrincipal.CustomerID
+            ' Customer is taken through Clone, while Principal is stored as the same object
+            ' returned by GetPrincipal.
+            typStockOrder.Customer = typWMSPrincipal.Customer.Clone
+            typStockOrder.Principal = typWMSPrincipal
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+    End Sub
+#End Region
+
+#Region " Update "
+
+    ''' <summary>
+    ''' Saves the order and its dependent records as one unit of work. It begins and commits its own
+    ''' transaction unless bWithinTxn is set, in which case the caller owns begin, commit and
+    ''' rollback. Every step after the first runs only while bSave is still True, so the first
+    ''' failing step stops the rest. Returns False on any failure.
+    ''' </summary>
+    Public Shared Function UpdateStockOrder(typStockOrder As LANTAVIA.Entities.cls_StockOrder, bFinancialOnly As Boolean, typConnection As LANTAVIA.Interfaces.IConnectionVars,
+                                            typRePriceConsignment As IRepriceConsignment, Optional bWithinTxn As Boolean = False, Optional bFromServer As Boolean = False) As Boolean
+        Dim bSave As Boolean = False
+
+        Try
+            Dim sSQL As String = ""
+            Dim bSendEmail As Boolean = False
+            Dim bHideValue As Boolean = False
+
+            ' With bWithinTxn the caller's open transaction is reused, and nothing here commits or
+            ' rolls back on the success or failure path.
+            If Not bWithinTxn Then typConnection.dbcConnector.BeginTransaction()
+
+            If Not bFinancialOnly Then
+                typStockOrder.PrincipalAddressID = clsAddress.SaveAddress(typStockOrder.PrincipalAddress, typConnection)
+                ' bSave starts False, so a full save continues only when the principal address
+                ' save returns an ID above -1.
+                If typStockOrder.PrincipalAddressID > -1 Then bSave = True
+                If bSave Then
+                    typStockOrder.ReceiverAddressID = clsAddress.SaveAddress(typStockOrder.ReceiverAddress, typConnection)
+                    If typStockOrder.ReceiverAddressID > -1 Then bSave = True
+                End If
+            End If
+
+            ' A financial-only save skips both address saves and goes straight to the field length
+            ' check and header update.
+            If bSave Or bFinancialOnly Then
+                bSave = clsCommonFunctions.CheckFieldLength(typStockOrder, "StockOrder", typConnection)
+                If bSave Then
+                    sSQL = GetSQL_Update_StockOrder(typStockOrder, typConnection)
+                    bSave = typConnection.dbcConnector.ExecTransaction(sSQL)
+                End If
+            End If
+
+            If bSave Then bSave = clsStockOrderLine.SaveStockOrderLines(typStockOrder, bFinancialOnly, typConnection)
+
+            If bSave Then bSave = clsStockOrderExtraCharges.SaveStockOrderExtraCharges(typStockOrder, typConnection)
+
+            If bSave Then bSave = clsStockOrderAnswer.SaveStockOrderAnswers(typStockOrder, typConnection)
+
+            ' Snapshot taken after lines, charges and answers are saved but before the back order,
+            ' consignment, reservation and cross-dock steps. The audit choice and the receipt
+            ' email below read this copy, so they reflect the order as it stood before those steps
+            ' ran.
+            Dim typPreviousState = typStockOrder.Clone
+
+            If bSave And typStockOrder._CreateBackOrder Then bSave = CreateBackOrder(typStockOrder, typRePriceConsignment, typConnection)
+
+            ' A pickup consignment is created only when pickup is required and the status is
+            ' neither of the two STOCK_ORDER_STATUS entries looked up here.
+            If bSave And typStockOrder.RequiresPickup = YesNoType.Yes AndAlso
+            (typStockOrder.StatusID <> clsParamVar.GetID(typConnection, "STOCK_ORDER_STATUS", 5, ReturnTypes.ID, False) And typStockOrder.StatusID <> clsParamVar.GetID(typConnection, "STOCK_ORDER_STATUS", 6, ReturnTypes.ID, False)) Then
+                bSave = CreateConsignment(typStockOrder, typConnection)
+            End If
+
+            ' Import exceptions are cleared for every status except the entry looked up here, so
+            ' an order left at that status keeps its exceptions.
+            If bSave And typStockOrder.StatusID <> clsParamVar.GetID(typConnection, "STOCK_ORDER_STATUS", 5, ReturnTypes.ID, False) Then
+                sSQL = clsStockOrderImportException.GetSQL_ClearAllExceptions(typStockOrder.ID, typConnection)
+                bSave = typConnection.dbcConnector.ExecTransaction(sSQL)
+            End If
+
+            ' Order Reservations
+            If bSave And typStockOrder._IsReceipt And typStockOrder.CustomerOrderID > 0 Then
+                bSave = UpdateCustomerOrderReservations(typStockOrder, typConnection, typRePriceConsignment)
+            End If
+
+            ' Receipt detection uses the snapshot, while the reservation and cross-dock steps read
+            ' _IsReceipt from the live object.
+            If bSave And typPreviousState._IsReceipt Then
+                clsAuditLog.AuditLog(ENumAuditLog_SourceName.clsStockOrder, EnumAuditLog_Action.Update_StockOrder_Receipting, typStockOrder.ID,
+                             "Order No: " & typStockOrder.OrderNo & "-" & typStockOrder.BackOrderNo, typConnection, True)
+                clsEvent.CreateStockOrderEvent(eEventType.StockOrder_Receipted, typStockOrder.ID, Guid.NewGuid, typConnection, True, 0, 0)
+            ElseIf bSave And bFinancialOnly Then
+                clsAuditLog.AuditLog(ENumAuditLog_SourceName.clsStockOrder, EnumAuditLog_Action.Update_StockOrder_Finance, typStockOrder.ID,
+                                     "Order No: " & typStockOrder.OrderNo & "-" & typStockOrder.BackOrderNo, typConnection, True)
+            ElseIf bSave Then
+                clsAuditLog.AuditLog(ENumAuditLog_SourceName.clsStockOrder, EnumAuditLog_Action.Update_StockOrder, typStockOrder.ID,
+                             "Order No: " & typStockOrder.OrderNo & "-" & typStockOrder.BackOrderNo, typConnection, True)
+            End If
+
+            ' Cross Dock Orders
+            If bSave And typStockOrder._IsReceipt AndAlso typStockOrder._WarehouseCreateCrossDockOrders Then
+                bSave = CreateCrossDockCustomerOrder(typStockOrder, typRePriceConsignment, typConnection)
+            End If
+
+            If Not bWithinTxn Then
+                If bSave Then bSave = typConnection.dbcConnector.CommitTransaction()
+                ' Rolls back when any step or the commit returned False. The error is reported
+                ' only if the connector holds an exception, so a step that returns False without
+                ' one rolls back with no message.
+                If bSave = False Then
+                    typConnection.dbcConnector.RollbackTransaction()
+                    If Not typConnection.dbcConnector.GetErrorException Is Nothing Then
+                        typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
+                    End If
+                End If
+            End If
+
+            ' if stock order email is flagged, send email
+            If bSave And typPreviousState._IsReceipt Then
+                ' Defaults are cached in a Shared field on first use and then reused for every
+                ' later call and connection.
+                If _typStockOrderDefaults Is Nothing Then _typStockOrderDefaults = New clsDefaultValueVar(typConnection, "STOCK_ORDER")
+                bSendEmail = (_typStockOrderDefaults.GetValue_DefaultValue("STOCKORD_SEND_EMAIL") = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.Value))
+                bHideValue = _typStockOrderDefaults.GetValue_HideValue("STOCKORD_SEND_EMAIL")
+                ' A stock return suppresses the email unless the setting's hide flag is set.
+                If typPreviousState.IsStockReturn = YesNoType.Yes And Not bHideValue Then bSendEmail = False
+                ' When the setting is mandatory, the per-order _EmailOrder choice replaces
+                ' everything decided above.
+                If _typStockOrderDefaults.GetValue_MandatoryValue("STOCKORD_SEND_EMAIL") Then bSendEmail = typStockOrder._EmailOrder
+
+                If bSendEmail Then
+                    clsStockOrderEmail.StockOrderEmail(typPreviousState, typConnection, bWithinTxn, False)
+                End If
+            End If
+        Catch ex As Exception
+            ' Inside a caller's transaction nothing is rolled back here, and the caller must do
+            ' so.
+            If Not bWithinTxn Then typConnection.dbcConnector.RollbackTransaction()
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return bSave
+    End Function
+#End Region
+
+End Class

@@ -1,0 +1,484 @@
+Imports System.Data.SqlTypes
+Imports System.Reflection
+Imports LANTAVIA.Entities
+Imports LANTAVIA.Enums
+Imports LANTAVIA.InterfacesWin
+Imports Newtonsoft.Json
+Imports System.Net.Http
+Imports DBStructure.clsConsignment
+Imports DBStructure.clsBarcodeScanLog
+Imports LANTAVIA.Interfaces
+
+Partial Public Class clsTMS_Manifest
+    Implements AdvancedTextBox.iGetDetails
+
+#Region "Properties and Variables"
+
+#End Region
+
+#Region "Functions"
+
+#Region "Consignment to Manifest LInking Logic (SetConsignmentToActiveManifest etc)"
+#Region "Scanning"
+
+    ' only process: 
+    ' A. Barcodes that should be on the manifest, that arenrt. 
+    ' B. Barcodes that shouldnt be on the manifest, but are. 
+    ' C. Barcodes that are on the manifest. (or should be). 
+    Private Shared Function ProcessScanIntoDepotRequest(ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars, rowManifestQueue As DataRow) As Boolean
+        Dim dsScanLog As DataSet
+        Dim typManifest As LANTAVIA.Entities.cls_TMS_Manifest
+        Dim vwNewManifestLines As New DataView
+        Dim strSQL As String = ""
+        Dim typScan As LANTAVIA.Entities.cls_BarcodeScanLog
+        Dim rowManifestLine As DataRow
+        Dim typTracking As New clsTrackingParams(typConnection)
+        Dim iTrackingID As Long
+        Dim to_add As Boolean
+        Dim bScanOK As Boolean = True
+        Dim manifest_type As e_ManifestType
+        Dim trackingPlanningIDs As New List(Of Long)
+        Dim lUserId As Long = 0
+        Dim lPrevConsignmentID As Long = 0
+        Dim lPrevTPID As Long = 0
+        Dim gNewParentCNScanId As Guid
+        Dim lCurrPlanID As Long
+        Dim outstandingPackageLines As DataView = Nothing
+        Dim packageToBeUpdated As LANTAVIA.Entities.cls_TMS_TransportPackage = Nothing
+        Dim bIsSplit As Boolean
+
+        Try
+            iTrackingID = rowManifestQueue("ManifestID")
+            lUserId = rowManifestQueue("UserID")
+            gNewParentCNScanId = Guid.NewGuid()
+            typManifest = GetTMS_Manifest(iTrackingID, typConnection, True)
+            ' A manifest that starts and ends at the same depot is treated as a provisional
+            ' sign-off. This type is used whenever lines are attached to it.
+            If typManifest.FromDepotID = typManifest.ToDepotID Then
+                manifest_type = e_ManifestType.ProvisionalSignOff
+            Else
+                manifest_type = e_ManifestType.StandardDeparture
+            End If
+            typManifest = GetTMS_Manifest(iTrackingID, typConnection, True)
+            Dim lManOldStatusID As Long = typManifest.StatusID
+            Select Case clsParamVar.GetEnum(typConnection, "MANIFEST_STATUS", typManifest.StatusID, ReturnTypes.DBValue, False)
+                Case e_ManifestStatus.Open, e_ManifestStatus.Closed
+                    Dim strstatus As String = ""
+                    Dim strUpdatedBy As String = ""
+
+                    strstatus = clsParamVar.GetValue(typConnection, "MANIFEST_STATUS", ReturnTypes.ID, typManifest.StatusID, ReturnTypes.txtValue, False, False)
+                    strUpdatedBy = clsUser.GetUserUName(rowManifestQueue("UserID"), typConnection)
+                    'fail: cannot scan into a manifest that is not in transit. 
+                    typConnection.chlHandler.Err_Handler(MethodInfo.GetCurrentMethod.Name, typConnection.chlHandler.GetMLMessage("clsTMS_Manifest_6", New String() {typManifest.ManifestNumber, strstatus, strUpdatedBy}), MsgBoxStyle.Critical)
+                    ' Returns True without touching any scan log rows for this queue entry.
+                    Return True
+
+                Case e_ManifestStatus.InTransit
+                    'now update manifest status and close the manifest. 
+                    typManifest.StatusID = GetManifestStatusID(e_ManifestStatus.AtDestination, typConnection)
+                    typManifest.ActFinishDateTime = Now
+                    typManifest.LastUpdated = Now
+                    typManifest.UpdatedByID = lUserId
+                    ' The completion flag is only set for ScanIntoDepotComplete. Other update
+                    ' types leave it unchanged.
+                    If rowManifestQueue("UpdateType") = e_ManifestQueueAction.ScanIntoDepotComplete Then
+                        typManifest.ScanIntoDepotCompleteFlag = YesNoType.Yes
+                    End If
+                    UpdateTMS_Manifest(typManifest, typConnection, False, False, False, True)
+                    ' make the fleet available again
+                    UpdateFleetStatus(iTrackingID, eFleetStatus.Available, typConnection)
+                    AdManifestStatusChangeToAuditLog(iTrackingID, typManifest.ManifestNumber, typManifest.StatusID, lManOldStatusID, typConnection, False)
+                ' A manifest already at its destination keeps its status, so only the times and
+                ' fleet are refreshed and no audit entry is written.
+                Case e_ManifestStatus.AtDestination
+                    typManifest.ActFinishDateTime = Now
+                    typManifest.LastUpdated = Now
+                    typManifest.UpdatedByID = lUserId
+                    If rowManifestQueue("UpdateType") = e_ManifestQueueAction.ScanIntoDepotComplete Then
+                        typManifest.ScanIntoDepotCompleteFlag = YesNoType.Yes
+                    End If
+                    UpdateTMS_Manifest(typManifest, typConnection, False, False, False, True)
+                    ' make the fleet available again
+                    UpdateFleetStatus(iTrackingID, eFleetStatus.Available, typConnection)
+
+            End Select
+            strSQL = GetSQL_BarcodeScanLog(typConnection, "WHERE ManifestQueueID = " & rowManifestQueue("ID"))
+            dsScanLog = typConnection.dbcConnector.GetDataSet(strSQL)
+            ' for each barcode:
+            If typConnection.dbcConnector.DatasetIsEmpty(dsScanLog) = TrueFalseErrorType.Error Then
+                typConnection.chlHandler.Err_Handler(MethodInfo.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                Return False
+            Else
+                For lngScanIndex As Integer = 0 To dsScanLog.Tables(0).Rows.Count - 1
+                    bScanOK = True
+                    typScan = Populate_BarcodeScanLog(dsScanLog, typConnection, lngScanIndex)
+                    ' Only the ScanOn action takes the add path. Every other scan action is
+                    ' treated as delivery into the depot.
+                    to_add = typScan.ScanActionID = clsParamVar.GetID(typConnection, "BARCODE_SCAN_ACTION", e_ManifestQueueAction.ScanOn, ReturnTypes.DBValue, False)
+                    ' CN Line and package are currently bound together 
+
+                    rowManifestLine = GetManifestLineDataRow(typScan.Barcode, iTrackingID, typConnection, typScan.TransportPackageID)
+                    ' A new parent scan GUID starts a new event group. This happens whenever the
+                    ' previous matched row had a package ID, or when the consignment or package
+                    ' differs from the previous matched row. Consecutive rows of the same
+                    ' unpackaged consignment share one GUID.
+                    If rowManifestLine IsNot Nothing AndAlso (lPrevTPID <> 0 OrElse (lPrevConsignmentID <> 0 AndAlso (rowManifestLine("ConsignmentID") <> lPrevConsignmentID Or rowManifestLine("TransportPackageID") <> lPrevTPID))) Then
+                        gNewParentCNScanId = Guid.NewGuid()
+                    End If
+
+                    ' For a scan-on, tracking status is stripped from the matched planning record.
+                    ' For a package, its scan logs are duplicated.
+                    If to_add Then ''or should be on the manifest. 
+                        ' if the barcode SHOULD be on the manifest, but is not. Add it. 
+                        trackingPlanningIDs.Clear()
+                        If rowManifestLine IsNot Nothing Then
+                            trackingPlanningIDs.Add(rowManifestLine("CurrentPlanningID"))
+                            RemoveAnyStatusTrackingFromManifest(trackingPlanningIDs, 0, typTracking, typConnection, False)
+                            If typScan.TransportPackageID > 0 Then
+                                typConnection.dbcConnector.ExecSQL(GetSQL_DuplicateBarcodeScanLogsForPackage(typScan, typConnection))
+                            End If
+                        End If
+                    Else
+                        ' check to see if this consignment SHOULD be on the Manifest. if it is(should be on a different manifest). remove From manifest.
+                        ' otherwise, just take the tracking status off of it. (can happen if you disembark a load.)
+
+                        If typScan.TransportPackageID = 0 Then
+                            ' Unpackaged barcodes that are still on a package line are taken off
+                            ' that package first. Only the first outstanding line is removed.
+                            outstandingPackageLines = clsTransportPackage.GetOutstandingTransportPackageLines(typScan.Barcode, typConnection)
+
+                            If outstandingPackageLines IsNot Nothing AndAlso outstandingPackageLines.Count > 0 Then
+                                ' only fetch the package object again if it is a different package
+                                If packageToBeUpdated Is Nothing OrElse packageToBeUpdated.ID <> outstandingPackageLines(0)("TransportPackageID") Then
+                                    packageToBeUpdated = clsTransportPackage.GetTMS_TransportPackage(outstandingPackageLines(0)("TransportPackageID"), typConnection, True)
+                                End If
+
+                                ' The removal and its commit share one transaction. On failure it
+                                ' rolls back and logs, and the scan still continues to delivery.
+                                typConnection.dbcConnector.BeginTransaction()
+                                Dim bUpdatePackage = clsTransportPackageLine.RemoveConsignmentLinesFromPackage(ePackageAuditSource.Manifest,
+                                                        New List(Of Long) From {outstandingPackageLines(0)("TransportPackageLineID")},
+                                                        New List(Of Long) From {outstandingPackageLines(0)("CurrentPlanningID")},
+                                                        outstandingPackageLines(0)("LocationReferenceID"),
+                                                        outstandingPackageLines(0)("ManifestType"),
+                                                        packageToBeUpdated,
+                                                typConnection)
+
+
+                                If bUpdatePackage Then
+                                    bUpdatePackage = typConnection.dbcConnector.CommitTransaction
+                                End If
+
+                                If (Not bUpdatePackage) Then
+                                    typConnection.dbcConnector.RollbackTransaction()
+                                    typConnection.chlHandler.Err_Handler(MethodInfo.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                                End If
+                            End If
+                        End If
+
+                        If rowManifestLine IsNot Nothing Then
+                            bIsSplit = rowManifestLine("CNItemLineID") > 0
+                            DeliverManifestLine(rowManifestLine("CurrentPlanningID"), rowManifestLine("ConsignmentID"), typConnection, Val(rowManifestLine("FreightTypeID").ToString()), typTracking, typManifest.ToDepotID, bIsSplit)
+                        Else
+
+                            If typScan.TransportPackageID > 0 Then
+                                ' No line on this manifest matched, so lines on other manifests
+                                ' are searched by package or barcode. Only the first row returned
+                                ' is used.
+                                vwNewManifestLines = GetOutstandingPackageManifestLines(typScan.TransportPackageID, typConnection)
+                            Else
+                                vwNewManifestLines = GetOutstandingManifestLines(typScan.Barcode, typConnection)
+                            End If
+                            ' If more than 1 in different manifests has the same CN or package. Scan Logs are connected to the wrong manifest cn or package, so always search for a manifest line with the same manifest so it can be used correctly
+                            If vwNewManifestLines IsNot Nothing AndAlso vwNewManifestLines.Count > 0 Then
+                                ' Status can be Scanned into depot or scanned onto stage, Ignore all other statuses.
+                                rowManifestLine = vwNewManifestLines(0).Row
+                                Dim bSameToDepot As Boolean = False
+
+                                ' Lines already scanned into a depot or onto a stage are delivered
+                                ' on their own manifest to that manifest's depot.
+                                If vwNewManifestLines(0)("StatusID") = clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.ScanIntoDepot, ReturnTypes.DBValue, False) OrElse vwNewManifestLines(0)("StatusID") = clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.ScanOntoStage, ReturnTypes.DBValue, False) Then
+                                    bIsSplit = vwNewManifestLines(0)("CNItemLineID") > 0
+                                    DeliverManifestLine(vwNewManifestLines(0)("ManifestLineID"), vwNewManifestLines(0)("ConsignmentID"), typConnection, Val(vwNewManifestLines(0)("FreightTypeID").ToString()), typTracking, vwNewManifestLines(0)("ToDepotID"), bIsSplit)
+                                    ' bSameToDepot is only set when the depots differ. When the
+                                    ' line's ToDepotID already equals this manifest's, the line
+                                    ' was delivered on its own manifest and is not re-attached
+                                    ' below.
+                                    If vwNewManifestLines(0)("ToDepotID") <> typManifest.ToDepotID Then
+                                        If vwNewManifestLines(0)("FromDepotID") = typManifest.FromDepotID Then
+                                            bSameToDepot = True
+                                        Else
+                                            ' Dont append this cn line to the new manifest if it does not have a the same from and major to depot
+                                            rowManifestLine = Nothing
+                                        End If
+                                    End If
+                                Else
+                                    ' For any other status the line is taken off its manifest, and
+                                    ' bScanOK carries the result.
+                                    bScanOK = RemoveTrackingFromManifest(vwNewManifestLines(0)("ManifestLineID"), 0, vwNewManifestLines(0)("ManifestType"), typTracking, 0, typConnection, False)
+                                    If vwNewManifestLines(0)("FromDepotID") = typManifest.FromDepotID Then
+                                        bSameToDepot = True
+                                    Else
+                                        ' Dont append this cn line to the new manifest if it does not have a the same from and major to depot
+                                        rowManifestLine = Nothing
+                                    End If
+                                End If
+
+                                ' Both flags must hold. The line is attached to this manifest,
+                                ' then re-read so that delivery uses the new line on this manifest
+                                ' rather than the old one.
+                                If bScanOK And bSameToDepot Then
+                                    ' Attach cn line to the Manifest 
+                                    SetConsignmentToActiveManifest(0, rowManifestLine("CurrentPlanningID"), iTrackingID, 0, manifest_type, typTracking, typConnection, False, 0, False, False, 0)
+
+                                    If bScanOK Then
+                                        rowManifestLine = GetManifestLineDataRow(typScan.Barcode, iTrackingID, typConnection, typScan.TransportPackageID)
+                                        If rowManifestLine IsNot Nothing Then
+                                            lCurrPlanID = rowManifestLine("CurrentPlanningID")
+                                        Else
+                                            ' If the re-read finds no line on this manifest, the
+                                            ' scan is not delivered here, and the fallback lookup
+                                            ' below is skipped because rowManifestLine is still
+                                            ' set.
+                                            bScanOK = False
+                                        End If
+                                    End If
+
+                                    If bScanOK Then
+                                        bIsSplit = rowManifestLine("CNItemLineID") > 0
+                                        DeliverManifestLine(lCurrPlanID, rowManifestLine("ConsignmentID"), typConnection, Val(rowManifestLine("FreightTypeID")), typTracking, typManifest.ToDepotID, bIsSplit)
+                                    End If
+                                End If
+                            End If
+                        End If
+
+                        ' Still unmatched: the current planning record at this manifest's origin
+                        ' depot is attached and delivered.
+                        If rowManifestLine Is Nothing Then
+                            ' Attach cn line to the manifest 
+
+                            If typScan.TransportPackageID > 0 Then
+                                rowManifestLine = GetCurrentTransportPackagePlanningID(typScan.TransportPackageID, typManifest.FromDepotID, typConnection)
+                            Else
+                                rowManifestLine = GetCurrentPlanningRecordDataRow(typScan.Barcode, typManifest.FromDepotID, typConnection, False, False)
+                            End If
+
+
+                            If rowManifestLine IsNot Nothing Then
+                                If bScanOK Then
+                                    bScanOK = SetConsignmentToActiveManifest(0, rowManifestLine("CurrentPlanningID"), iTrackingID, 0, manifest_type, typTracking, typConnection, False, 0, False, False, 0)
+
+                                    If bScanOK Then
+                                        ' lCurrPlanID is read from the connector's last identity
+                                        ' straight after the call. Any insert placed between the
+                                        ' two would change which ID is taken.
+                                        lCurrPlanID = typConnection.dbcConnector.Identity
+                                    End If
+                                End If
+
+                                If bScanOK Then
+                                    bIsSplit = rowManifestLine("CNItemLineID") > 0
+                                    DeliverManifestLine(lCurrPlanID, rowManifestLine("ConsignmentID"), typConnection, Val(rowManifestLine("FreightTypeID")), typTracking, typManifest.ToDepotID, bIsSplit)
+                                End If
+                            ElseIf Not String.IsNullOrEmpty(typScan.Barcode) Then
+                                clsUnmatchedBarcodes.InsertUnmatchedBarcodes(New LANTAVIA.Entities.cls_UnmatchedBarcodes With {.Barcode = typScan.Barcode, .BarcodeScanLogID = typScan.ID, .ScanWhen = typScan.ScanDate}, typConnection)
+                            End If
+                        End If
+
+                        ' Add Audit Log for Transport Package Only if all the lines were Delivered
+                        ' No Line Dilivered Audit Log will be added if only one line needs to be delivered
+                        If rowManifestLine IsNot Nothing Then
+                            If typScan.TransportPackageID > 0 Then
+                                clsEvent.CreateTransportPackageConsignmentEvents(eEventType.DeliveredToDepot, typScan.TransportPackageID, iTrackingID, typConnection, False)
+                            Else
+                                clsEvent.CreateConsignmentEvent(eEventType.DeliveredToDepot, rowManifestLine("ConsignmentID"), rowManifestLine("CNItemLineID"), iTrackingID, gNewParentCNScanId, typConnection, False, 0, 0)
+                            End If
+
+                            If typScan.TransportPackageID > 0 Then
+                                clsTMS_FleetTracking.CreateLatestTrackingRecordForFleetFromPackage(typConnection, typScan.TransportPackageID, Now, typManifest.ID, typManifest.ToDepotID, False)
+                            Else
+                                clsTMS_FleetTracking.CreateLatestTrackingRecordForFleet(typConnection, rowManifestLine("ConsignmentID"), Now, typManifest.ID, typManifest.ToDepotID, 0)
+                            End If
+
+                            lPrevConsignmentID = rowManifestLine("ConsignmentID")
+                            lPrevTPID = rowManifestLine("TransportPackageID")
+                        End If
+                    End If
+                Next
+            End If
+            ' True once every row has been visited, even if some scans failed. bScanOK does not
+            ' reach the return value.
+            Return True
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        Finally
+            ' The view may have been replaced inside the loop. Only the last one assigned is
+            ' disposed here.
+            If vwNewManifestLines IsNot Nothing Then
+                vwNewManifestLines.Dispose()
+            End If
+        End Try
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' All fleet status updates are joined into one SQL batch, so the vehicles on the manifest
+    ''' change together in a single transaction.
+    ''' </summary>
+    Private Shared Function UpdateFleetStatus(lManifestID As Long, eFleetStatus As eFleetStatus, typConnection As LANTAVIA.Interfaces.IConnectionVars) As Boolean
+        Dim strSQL As String = String.Empty
+        Dim lstManifestFleet As List(Of LANTAVIA.Entities.cls_TMS_ManifestFleet) = clsTMS_ManifestFleet.GetManifestFleets(lManifestID, typConnection)
+
+        For i = 0 To lstManifestFleet.Count - 1
+            strSQL = strSQL & clsFleet.GetSQL_SetFleetStatus(lstManifestFleet(i).FleetID, eFleetStatus, typConnection)
+        Next
+
+        ' This function already handles BEGIN and START of transaction and does it's return statement appropriately 
+        Return clsCommonFunctions.CompleteTransaction(typConnection, strSQL)
+    End Function
+
+    ''' <summary>
+    ''' Sets one manifest line to Delivered at lManifestToDepotID and updates its consignment or
+    ''' package. Returns False when the line cannot be delivered or an exception is caught.
+    ''' </summary>
+    Private Shared Function DeliverManifestLine(ByVal lManifestLineID As Long, ByVal lConsignmentID As Long, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars, ByVal lFreightTypeID As Long, ByVal typTracking As clsTrackingParams, ByVal lManifestToDepotID As Long, bIsSplit As Boolean, Optional ByVal bWithinTxn As Boolean = False) As Boolean
+        Dim typManifestLine As LANTAVIA.Entities.cls_TMS_ManifestLine
+        Dim strSQL As String = ""
+        Dim bSuccess As Boolean
+        Dim dsCreateDest As DataSet
+
+        Dim lDestCNID As Long
+        Dim colDestCNLineIDs As New List(Of Long)
+        Dim bDeliver As Boolean
+
+        Try
+
+
+            typManifestLine = clsManifestLine.GetTMS_ManifestLine(lManifestLineID, typConnection)
+            Select Case clsParamVar.GetEnum(typConnection, "TRACKING_STATUS", typManifestLine.LineStatusID, ReturnTypes.DBValue, False)
+                ' Lines still loaded, in transit or at an unmatched stage pass through
+                ' ScanIntoDepot before being set to Delivered.
+                Case e_TrackingStatus.Loaded, e_TrackingStatus.InTransit, e_TrackingStatus.OnStageAtDepot, e_TrackingStatus.ScanIntoDepotNM, e_TrackingStatus.ScanOntoStageNM
+                    bSuccess = SetManifestLineTo(lManifestLineID, e_TrackingStatus.ScanIntoDepot, typTracking, lFreightTypeID, typConnection, bWithinTxn, 0)
+                Case e_TrackingStatus.Undelivered
+                    'first set the undelivered line to armed, then do a scan into depot. 
+                    RemoveAnyStatusTrackingFromManifest(New List(Of Long) From {typManifestLine.ID}, 0, typTracking, typConnection, bWithinTxn)
+                    Dim objManifestType As e_ManifestType
+                    objManifestType = typManifestLine.ManifestType
+                    SetConsignmentToActiveManifest(0, typManifestLine.PrevPlanningID, typManifestLine.ManifestID, 0, objManifestType, typTracking, typConnection, bWithinTxn, 0, False, False, 0)
+                    typManifestLine = clsManifestLine.GetTMS_ManifestLine(String.Format(" WHERE ManifestID = {0} AND PrevPlanningID = {1}", typManifestLine.ManifestID, typManifestLine.PrevPlanningID), typConnection)
+                    lManifestLineID = typManifestLine.ID
+            End Select
+
+            ' Every status reaches this step. Lines in any status not listed above go straight to
+            ' Delivered.
+            bSuccess = SetManifestLineTo(lManifestLineID, e_TrackingStatus.Delivered, typTracking, lFreightTypeID, typConnection, bWithinTxn, 0)
+
+            If bSuccess Then
+                If typManifestLine.TransportPackageID > 0 Then
+                    ' Package lines return here. Their consignments are updated by
+                    ' UpdateTransportPackageConsignments, and none of the steps below run for
+                    ' them.
+                    Return UpdateTransportPackageConsignments(typManifestLine, lManifestToDepotID, typConnection, bWithinTxn)
+                Else
+                    If bIsSplit = False Then
+                        bDeliver = True
+                    Else
+                        ' if all other items on this consignment are  AT lManifestToDepotID, 
+                        bDeliver = clsCNItemLine.CheckAllItemsAtLocation(lConsignmentID, e_LocationReferenceType.Depot, lManifestToDepotID, typConnection)
+                    End If
+                End If
+            End If
+
+            If bSuccess And bDeliver And lConsignmentID > 0 Then
+                'Rule 1
+                If typManifestLine.ManifestType = e_ManifestType.Delivery Then
+                    UpdateConsigmmentStatus(lConsignmentID, eConsignOperStatus.OutForDelivery,
+                                        typConnection, eConsignFinStatus.None, bWithinTxn,
+                                        False, DateTime.MinValue, -1)
+                End If
+                ' part 2 - if this is an outstanding consignment. create a new Cn and generate a new desthub to go there. 
+                strSQL = "SELECT DeliveryDepotID, AutoDelivery FROM TMS_Consignment WHERE ID = " & lConsignmentID
+                dsCreateDest = typConnection.dbcConnector.GetDataSet(strSQL)
+
+                ' step3. 
+                Select Case typConnection.dbcConnector.DatasetIsEmpty(dsCreateDest)
+                    Case TrueFalseErrorType.Error
+                        typConnection.chlHandler.Err_Handler(MethodInfo.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                    Case TrueFalseErrorType.False
+                        ' A DBNull DeliveryDepotID cannot convert to Long. The exception lands in
+                        ' the Catch and the function returns False.
+                        lDestCNID = dsCreateDest.Tables(0).Rows(0)("DeliveryDepotID")
+                        ' Delivered only when the manifest ends at the consignment's delivery
+                        ' depot and the line type is neither ProofOfDelivery nor
+                        ' Inter_Depot_Transfer. For example, ToDepotID 12 with DeliveryDepotID 12
+                        ' on a Delivery line gives Delivered.
+                        If lManifestToDepotID = lDestCNID And typManifestLine.ManifestType <> e_ManifestType.ProofOfDelivery And typManifestLine.ManifestType <> e_ManifestType.Inter_Depot_Transfer Then
+                            bSuccess = clsConsignment.UpdateConsigmmentStatus(lConsignmentID, eConsignOperStatus.Delivered,
+                                                typConnection, eConsignFinStatus.None, bWithinTxn, False, DateTime.MinValue, -1)
+
+                            ' With AutoDelivery, all item lines of the consignment get a
+                            ' destination record and the status goes back to OutStanding. The
+                            ' Delivered status above was already written separately.
+                            If bSuccess And dsCreateDest.Tables(0).Rows(0)("AutoDelivery") = YesNoType.Yes Then
+                                strSQL = "SELECT TMS_CNItemLine.ID FROM TMS_CNItemLine "
+                                strSQL &= " INNER JOIN TMS_ConsignmentLine ON TMS_ConsignmentLine.ID = TMS_CNItemLine.ConsignmentLineID "
+                                strSQL &= " WHERE TMS_ConsignmentLine.ConsignmentID = " & lConsignmentID
+
+                                dsCreateDest = typConnection.dbcConnector.GetDataSet(strSQL)
+                                Select Case typConnection.dbcConnector.DatasetIsEmpty(dsCreateDest)
+                                    Case TrueFalseErrorType.Error
+                                        typConnection.chlHandler.Err_Handler(MethodInfo.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                                        Return False
+                                    ' An empty result leaves colDestCNLineIDs empty, and the
+                                    ' destination record is still built from the empty list.
+                                    Case TrueFalseErrorType.False
+
+                                        For Each row As DataRow In dsCreateDest.Tables(0).Rows
+                                            colDestCNLineIDs.Add(row("ID"))
+                                        Next
+                                End Select
+
+                                ' A transaction is opened only when the caller has none. With
+                                ' bWithinTxn the caller owns the commit and rollback.
+                                If Not bWithinTxn Then
+                                    typConnection.dbcConnector.BeginTransaction()
+                                End If
+
+                                strSQL = clsConsignmentLine.GetSQL_CreateDestinationRecord(New LANTAVIA.Entities.cls_TMS_Consignment With {.ID = lConsignmentID, .DeliveryDepotID = lDestCNID}, colDestCNLineIDs, typConnection)
+                                bSuccess = typConnection.dbcConnector.ExecTransaction(strSQL)
+                                If bSuccess Then
+                                    ' True joins the transaction opened above, so this status
+                                    ' change and the destination record commit or roll back
+                                    ' together.
+                                    bSuccess = UpdateConsigmmentStatus(lConsignmentID, eConsignOperStatus.OutStanding, typConnection, eConsignFinStatus.None, True, False, DateTime.MinValue, -1)
+                                End If
+
+                                If Not bWithinTxn Then
+                                    If bSuccess Then
+                                        bSuccess = typConnection.dbcConnector.CommitTransaction
+                                    End If
+
+                                    If Not bSuccess Then
+                                        typConnection.dbcConnector.RollbackTransaction()
+                                        typConnection.chlHandler.Err_Handler(MethodInfo.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                                    End If
+                                End If
+                            End If
+                        End If
+                End Select
+            End If
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            Return False
+        End Try
+        Return bSuccess
+
+
+    End Function
+#End Region
+#End Region
+
+#End Region
+
+End Class

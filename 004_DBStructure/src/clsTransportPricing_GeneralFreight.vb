@@ -1,0 +1,538 @@
+Imports CommonLibrary
+Imports DBConnector
+
+Imports LANTAVIA_DX_Controls
+Imports LANTAVIA.Enums
+Imports LANTAVIA.Interfaces
+Imports LANTAVIA.Entities
+
+Partial Public Class clsTransportPricing_GeneralFreight
+	Implements LANTAVIA.Interfaces.IConsignmentPricingInterface
+
+	' REFERENCE
+	' Pricing Code to point to general freight
+
+	' ====================================================================================================================
+	' ** VARIABLES
+	' --------------------------------------------------------------------------------------------------------------------
+	' ***	PRIVATE VARIABLES
+	Private _eOverallMethod As enumConOverallPricingMethod
+	Private _eBasicChargeMethod As enumWeightBasicChargeMethod
+
+	Private _lstMainPricingCodes As New List(Of clsNewPricingCodeVariables)
+
+	Private _typFuelLevyCode As clsNewPricingCodeVariables
+	Private _typSecondPrcCode As clsNewPricingCodeVariables
+
+	' All the Associated Pricing Codes
+	Private _glAssocPrcCodes As New List(Of clsNewPricingCodeVariables)
+
+	Private _typCommodityVar As clsCommodityVariables
+	Private _typCommodityChargeMethod As clsCommodityChargeMethodVariables
+	Private _typSRDefaults As cls_SenderReceiverDefault
+
+	Private _typPricingDefaultVar As clsDefaultValueVar
+
+	Private _sCubicUOM As String		= "Kg"							' Default to Kg
+
+	Private _bUseTonnesForWeightCalculation As Boolean	= False
+
+	Private _dPalletExcessWeightThreshold As Double = 1000
+
+	Private _bAnyWeightBasedItems As Boolean	= False
+	Private _glWeightBasedProducts As New List(Of Long)
+	Private _glWeightBasedLines As New List(Of Long)
+
+	' Add functionality to pricing so that depending on a variable set, auto charge line added to the consignment with the total consignment Charge
+	' Explicitly assigned default value to False
+	Private _bAutoPricingChargeItem As Boolean = False
+
+	' Allow to override pricing per individual line
+	Private _bAllowZeroQtyLinesToPass As Boolean = False
+
+	Private _typCalc As cls_TMSPricingCalculationVariables
+
+	' Variable that contains the information if Rack Rate can be used for the Customer when Customer specific prices does not exist
+	' Default is True (1)
+	Private _bAllowRackRateForCustomer As Boolean = True
+
+	Private _typConnection As IConnectionVars
+
+	Private _bSumByTotalCubicOrDead As Boolean = False
+
+	' Parameter: EXCEED_DIMENSIONS_CAUSES_EXCEPTION
+	Private _bExceedDimensionsCausesException As Boolean = False
+
+	Private _lShowDeclaredValues As Long = -1
+
+	' ====================================================================================================================
+	' ** FUNCTION		    : FormCurrency
+	' ====================================================================================================================
+	Private Function FormCurrency(ByVal decValue As Decimal) As String
+		Return gcmlFunction.FormatCurrency(decValue, 2, 4)
+	End Function
+
+	' ====================================================================================================================
+	' ** FUNCTION		    : FormQty
+	' ====================================================================================================================
+	Private Function FormQty(ByVal decValue As Decimal) As String
+		Return gcmlFunction.FormatQuantity(decValue, 0, 2, 4)
+	End Function
+
+	' ====================================================================================================================
+	' ** NEW
+	' --------------------------------------------------------------------------------------------------------------------
+	' ** Class 		        : clsTransportPricing_GeneralFreight
+	' ====================================================================================================================
+	Public Sub New(ByVal lPricingCodeID As Long, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars)
+		Try
+			_typConnection = typConnection
+			_typPricingDefaultVar = New clsDefaultValueVar(typConnection, "PRICING")				' Load the default values into memory so they can be accessed by all the routines
+			_typCalc = New cls_TMSPricingCalculationVariables
+			' Val returns 0 for a blank or non-numeric setting. That value falls below 1, and
+			' the internal fuel levy code is used.
+			Dim lFuelLevyPricingID As Long = Val(_typPricingDefaultVar.GetValue_DefaultValue("TMS_FUEL_LEVY_PRICING"))
+
+			' If the Parameter: USE_MULTIPLE_MAIN_CODES is set to YES, all the Pricing Codes based on the Parameter: MAIN_PRICING_CODES are used
+			If _typPricingDefaultVar.GetValue_DefaultValue("USE_MULTIPLE_MAIN_CODES") = clsYesNoVar.Yes(typConnection) Then
+
+				' For each Price Code Parameter in "MAIN_PRICING_CODES"
+				' Set lPricingCodeId = [NumField1]
+
+				Dim dstMultiplePricingCodes As DataSet = clsParamVar.GetDataset(_typConnection, "MAIN_PRICING_CODES", True, False, False)
+				' On a dataset error the main code list stays empty. An empty dataset also
+				' adds no codes.
+				If _typConnection.dbcConnector.DatasetIsEmpty(dstMultiplePricingCodes) = TrueFalseErrorType.Error Then
+					_typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, _typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+				Else
+					For Each row As DataRow In dstMultiplePricingCodes.Tables(0).Rows
+						' In multi-code mode each row's NumField1 replaces the lPricingCodeID
+						' passed in, so the argument is not used.
+						lPricingCodeID = CType(row("NumField1"), Long)
+						_lstMainPricingCodes.Add(clsPricingCode.GetPricingCodeVars(lPricingCodeID, _typConnection.chlHandler, _typConnection.prmParameters, False))
+					Next
+				End If
+
+			Else
+				' A single PricingCodeId is passed as a Parameter
+				_lstMainPricingCodes.Add(clsPricingCode.GetPricingCodeVars(lPricingCodeID, _typConnection.chlHandler, _typConnection.prmParameters, False))
+			End If
+			_typSecondPrcCode = Nothing
+
+			Dim lSecondCommodityPricingID As Long = Val(_typPricingDefaultVar.GetValue_DefaultValue("SECOND_CN_COMM_PRICING"))
+			' With no positive ID set, the second commodity code stays Nothing.
+			If lSecondCommodityPricingID > 0 Then
+				_typSecondPrcCode = clsPricingCode.GetPricingCodeVars(lSecondCommodityPricingID, _typConnection.chlHandler, _typConnection.prmParameters, False)
+			End If
+
+			' Auto charge line depends on a variable
+			_bAutoPricingChargeItem = (Val(_typPricingDefaultVar.GetValue_DefaultValue("AUTO_CREATE_PRICING_ITEM")) = clsYesNoVar.Yes(typConnection))
+
+			' Allow to override pricing per individual line
+			' Setting of the permissible overrides for each Consignment
+			_bAllowZeroQtyLinesToPass = (Val(_typPricingDefaultVar.GetValue_DefaultValue("ALLOW_ZERO_QTY_CON_LINES")) = clsYesNoVar.Yes(typConnection))
+			_typCalc.bApplyMinToWhole = (Val(_typPricingDefaultVar.GetValue_DefaultValue("TMS_APPLY_MIN_TO_DOC")) = clsYesNoVar.Yes(typConnection))
+			_typCalc.bApplyQtyToMinimum = (Val(_typPricingDefaultVar.GetValue_DefaultValue("TMS_LINE_APPLY_QTY_TO_MINIMUM")) = clsYesNoVar.Yes(typConnection))
+			_bSumByTotalCubicOrDead = (Val(_typPricingDefaultVar.GetValue_DefaultValue("SUM_BY_TOTAL_CUBIC_OR_DEAD")) = clsYesNoVar.Yes(typConnection))
+
+			' Parameter: EXCEED_DIMENSIONS_CAUSES_EXCEPTION
+			_bExceedDimensionsCausesException = (Val(_typPricingDefaultVar.GetValue_DefaultValue("TMS_EXCEEDS_DIMENSIONS_CAUSES_EXCEPTION")) = clsYesNoVar.Yes(typConnection))
+
+			If lFuelLevyPricingID < 1 Then
+				' Default to the Default pricing code
+				_typFuelLevyCode = New clsNewPricingCodeVariables(enumInternalPricingCode.TMSFuelLevy, _typConnection.chlHandler, _typConnection.prmParameters)
+			Else
+				' Pick up the Fuel Levy Code
+				_typFuelLevyCode = clsPricingCode.GetPricingCodeVars(lFuelLevyPricingID, _typConnection.chlHandler, _typConnection.prmParameters, False)
+			End If
+
+			_typCommodityChargeMethod = New clsCommodityChargeMethodVariables(_typConnection)
+
+			' Need the Default Product for the Pricing Code
+			_typCommodityVar = New clsCommodityVariables(_typConnection)
+
+			' Get the Pallet Excess Weight Threshold
+			_dPalletExcessWeightThreshold = clsTransportPricingCommon.GetPalletExcessWeightThreshold(_dPalletExcessWeightThreshold, _typConnection)
+
+			' Added Conversion to Tonnes on Company Pricing Level
+			If _typPricingDefaultVar.GetValue_DefaultValue("USE_TONNES_FOR_WEIGHT_CALC") = clsYesNoVar.Yes(_typConnection) Then
+				_bUseTonnesForWeightCalculation = True
+				' The cubic unit label follows the tonnes setting, so weights and their label
+				' stay in step.
+				_sCubicUOM = "Tonne"
+			End If
+
+		Catch ex As Exception
+			' An exception here leaves every later field at its declared default. Pricing can
+			' still be called with that partial setup.
+			typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+		End Try
+
+	End Sub
+
+	Public ReadOnly Property PricingCodes As List(Of clsNewPricingCodeVariables)
+		Get
+			' This returns the live list, so callers that change it change the codes used by
+			' Calculate.
+			Return _lstMainPricingCodes
+		End Get
+	End Property
+	' ====================================================================================================================
+	' ** SUB		        : CALCULATE PUBLIC
+	' --------------------------------------------------------------------------------------------------------------------
+	' **  Class 		    : clsTransportPricing_GeneralFreight
+	' --------------------------------------------------------------------------------------------------------------------
+	' ==================================================================================================================== 
+	Public Function Calculate(ByRef typConsignment As cls_TMS_Consignment) As Boolean Implements LANTAVIA.Interfaces.IConsignmentPricingInterface.Calculate
+		Calculate = False
+
+		Try
+			Dim strFuelLevyMessage As String = String.Empty
+			Dim typLineChargeDetail As New cls_TMSPricingLineChargeDetail(_typConnection)
+
+			Dim typCalcClsConsignments As List(Of cls_TMS_Consignment) = Nothing		'Calculation involving consolidation
+			Dim htblLinesByPrcCode As New Dictionary(Of Long, List(Of cls_TMS_ConsignmentLine))()			' Hashtable for holding the lines by PrcCd.ID
+			Dim typOldConsignment As cls_TMS_Consignment = typConsignment
+			' Add the consolidation Assembly only if the client is set up for consolidation.
+			If typConsignment.Customer.AllowConsolidatedPricing = YesNoType.Yes Then
+				typCalcClsConsignments = GetConsolidatedConsignment(typOldConsignment)
+			End If
+
+			' If consolidation returns nothing or an empty list, the consignment is priced on
+			' its own.
+			If typCalcClsConsignments Is Nothing OrElse typCalcClsConsignments.Count = 0 Then
+				typCalcClsConsignments = New List(Of cls_TMS_Consignment)
+				typCalcClsConsignments.Add(typConsignment)
+			End If
+
+			For Each typCalcClsConsignment As cls_TMS_Consignment In typCalcClsConsignments
+
+				' Need to store the Lines by Pricing Code ID
+				' The key is the relevant Pricing Code ID, the value for the entry is a List of ConsignmentLine objects
+				htblLinesByPrcCode.Clear()
+
+				' The subtotal is captured before any pricing, so the revenue step can tell
+				' whether the price changed.
+				Dim decOriginalSubTotal As Decimal = typCalcClsConsignment.SubTotal
+				typCalcClsConsignment._SubTotalBeforeCalc = decOriginalSubTotal
+				_typCalc.PricingDefaultVar = _typPricingDefaultVar
+				_typCalc.AutoPricingChargeItem = _bAutoPricingChargeItem
+
+				' Need to decide before calculating the consignment if the pricing is going to use declared or actual quantities
+				DecideToUseDeclaredOrActual(typCalcClsConsignment)
+
+				' Populate the Pricing Description line on Line and Consignment Level
+				clsTransportPricingCommon.InitialisePricingDescriptions(typCalcClsConsignment, _typConnection)
+
+				' The flag is reset before the dimension check, so it reflects this run only.
+				typCalcClsConsignment.DimensionsExceededFlag = YesNoType.No
+				Dim exceedsDimension As Long = CLng(clsParamVar.GetNumericValue(_typConnection, "CONSIGNMENT_IMPORT_EXCEPTION_TYPE", ReturnTypes.NumericID, "EXCEED_MAX_DIMENSIONS_EXCEPTION", ReturnTypes.Name, False, False))
+				For Each ch As cls_TMS_CNImportExceptions In typConsignment.ConsignmentExceptions
+					If ch.ConsignmentImportExceptionTypeID = exceedsDimension Then
+						' Removing an item breaks the For Each enumerator, so the loop must
+						' exit straight after the first removal. Only one matching exception
+						' is removed per run.
+						typConsignment.ConsignmentExceptions.Remove(ch)
+						Exit For
+					End If
+				Next
+				' Get the current Debtor Rules object for use
+				GetDebtorBasedRules(typCalcClsConsignment)
+
+				CheckMaxDimensionsAndWeight(typCalcClsConsignment)
+
+				_bAnyWeightBasedItems = False
+
+				Dim lstCnLines As List(Of cls_TMS_ConsignmentLine) = typCalcClsConsignment.ConsignmentLines.ToList()
+				Dim lstDoc_With_ManualPriceLines = lstCnLines.Where(Function(x) x.UseManualPrice = 1).ToList()
+				' Allow to override pricing per individual line
+				Dim lstDoc_Without_ManualPriceLines = lstCnLines.Where(Function(x) x.UseManualPrice = 0).ToList()
+
+				' Only lines without a manual price go through the pricing codes. Manual lines
+				' are priced after the loop, and the full set is put back further down.
+				typCalcClsConsignment.ConsignmentLines = lstDoc_Without_ManualPriceLines.ToArray
+
+				' Set/Reset Ready for Calculation
+				SetConsignmentInitialise(typCalcClsConsignment)
+
+				GetSenderReceiverDefault(typCalcClsConsignment)
+
+				' Start Multiple Line Process
+				For Each typCurrentPrcCode As clsNewPricingCodeVariables In _lstMainPricingCodes
+
+					' With several codes, each code prices its own clones with LineTotal
+					' zeroed and descriptions cleared, so the stored per-code lists stay
+					' independent. With one code the lines are priced in place.
+					If _lstMainPricingCodes.Count > 1 Then
+						Dim lstLinesDuplicate As New List(Of cls_TMS_ConsignmentLine)
+						For Each line As cls_TMS_ConsignmentLine In lstCnLines
+							lstLinesDuplicate.Add(DirectCast(line.Clone(), cls_TMS_ConsignmentLine))
+
+							Dim lastIndex = lstLinesDuplicate.Count - 1
+							lstLinesDuplicate(lastIndex).CalcDescription.Clear()
+							lstLinesDuplicate(lastIndex).CommodityDetailDesc.Clear()
+							lstLinesDuplicate(lastIndex).LineTotal = 0
+						Next
+						typCalcClsConsignment.ConsignmentLines = lstLinesDuplicate.ToArray
+					End If
+
+					typCurrentPrcCode.AssignValuesToPricingCode(typCalcClsConsignment, Nothing)
+
+					GetPotentialExtraCharges(typCalcClsConsignment, typCurrentPrcCode)
+
+					' Only perform the line item calcs if there is a Consignment with lines to cost
+					If typCalcClsConsignment.ConsignmentLines.Count > 0 Then
+
+
+						Dim bSkipCalculation As Boolean = False
+						CheckSkipCalculation(bSkipCalculation, typCalcClsConsignment, typLineChargeDetail, typCurrentPrcCode)
+
+						' Needs Bypass indicator check here as well - no charge should be done for any means
+						If Not bSkipCalculation Then
+							' 1. Calculate Product Charges only if not auto Pickup or Delivery charge
+							CalculateProductCharges(typLineChargeDetail, typCalcClsConsignment, strFuelLevyMessage, typCurrentPrcCode)
+
+							' 2. START
+							' Palletisation is done on every line and for every code. So cannot move this block outside of the pricing code loop.
+							CalculatePalletCharges(typLineChargeDetail, typCalcClsConsignment, strFuelLevyMessage, typCurrentPrcCode)
+
+							' 3. Calculate Customer Weight rates
+							CalculateWeightCharges(typCalcClsConsignment, strFuelLevyMessage, typLineChargeDetail, typCurrentPrcCode)
+						End If
+
+						' A pricing code ID listed twice in MAIN_PRICING_CODES makes Add
+						' throw. That ends in the outer catch, and Calculate returns False.
+						htblLinesByPrcCode.Add(typCurrentPrcCode.prmPricingCode.ID, typCalcClsConsignment.ConsignmentLines.ToList())
+					Else
+						' With no lines to cost, the consignment counts as priced. The
+						' no-lines result is set only when there are no manual lines either.
+						typCalcClsConsignment.PricedOK = YesNoType.Yes
+						If lstDoc_With_ManualPriceLines.Count = 0 Then
+							SetConsignmentNoLinesResult(typCalcClsConsignment)
+						End If
+					End If
+
+				Next
+
+				typCalcClsConsignment._PricedWeight = _typCalc.TotalWeight
+				typCalcClsConsignment.ChargeWeight = _typCalc.TotalWeight
+				' Set the DG weight in the consignment Pricing Cls
+				_typCalc.TotalDangerousGoodsWeight = _typCalc.TotalDangerousGoodsWeight
+
+				' Average the charge quantity and charge rate for multiple main pricing codes for the same line
+				If _lstMainPricingCodes.Count > 1 Then
+					' Each per-code list was cloned from lstCnLines in the same order, so
+					' index i names the same line in every list. The merged result is written
+					' onto the original line objects. Example with two codes: quantities 10
+					' and 14 and totals 50 and 70 give LineTotal 120, ChargeQuantity 12 and
+					' ChargeRate 10.
+					For i As Integer = 0 To lstCnLines.Count - 1
+						Dim dLineChargeQty As Decimal = 0
+						Dim decSumLineChargeRate As Decimal = 0
+
+						' bIsFirst clears the leading line's descriptions once, before the
+						' per-code texts are appended.
+						Dim bIsFirst As Boolean = True
+						Dim lineLeading As cls_TMS_ConsignmentLine = lstCnLines(i)
+						lineLeading.PricedOK = YesNoType.Yes
+						For Each key In htblLinesByPrcCode.Keys
+							Dim lineIterated As cls_TMS_ConsignmentLine = htblLinesByPrcCode(key)(i)
+							dLineChargeQty += lineIterated.ChargeQuantity
+							decSumLineChargeRate += lineIterated.LineTotal
+
+							If bIsFirst Then
+								lineLeading.CalcDescription.Clear()
+								lineLeading.CommodityDetailDesc.Clear()
+							End If
+
+							If lineLeading.CalcDescription.Length > 0 Then
+								lineLeading.CalcDescription.AppendLine()
+								lineLeading.CommodityDetailDesc.AppendLine()
+							End If
+
+							lineLeading.CalcDescription.Append(lineIterated.CalcDescription)
+							' The pricing code name is added as a heading only when that code
+							' produced commodity detail.
+							If lineIterated.CommodityDetailDesc.Length > 1 Then
+								lineLeading.CommodityDetailDesc.AppendLine(clsParamVar.GetValue(_typConnection, "PRICING_CODE", ReturnTypes.Name, key, ReturnTypes.ID, False, False) & ":")
+							End If
+							lineLeading.CommodityDetailDesc.Append(lineIterated.CommodityDetailDesc)
+							' If any one code fails a line, the line and the consignment are
+							' both marked not priced.
+							If lineIterated.PricedOK = YesNoType.No Then
+								typCalcClsConsignment.PricedOK = YesNoType.No
+								lineLeading.PricedOK = YesNoType.No
+							End If
+							bIsFirst = False
+						Next
+
+						lineLeading.LineTotal = System.Convert.ToDouble(decSumLineChargeRate)
+						' Keys.Count is not zero here. Every code is added once the lines are
+						' non-empty, because the clones come from lstCnLines.
+						lineLeading.ChargeQuantity = dLineChargeQty / htblLinesByPrcCode.Keys.Count
+						If lineLeading.ChargeQuantity <> 0 Then
+							lineLeading.ChargeRate = lineLeading.LineTotal / lineLeading.ChargeQuantity
+						Else
+							lineLeading.ChargeRate = 0
+						End If
+					Next
+				End If
+
+				SetConsignmentAggregateSubTotal(typCalcClsConsignment)
+
+
+				' When Manual price is used - assign the values to the lines and the calculation descriptions - after the calculation block only and immediately when assigning the subtotal
+				For Each line In lstDoc_With_ManualPriceLines
+					line.CalcDescription.Clear()
+					line.CalcDescription.AppendLine("Manual Price ($" & line.ManualPrice & ") applied")
+					line.CommodityDetailDesc.Clear()
+					line.CommodityDetailDesc.AppendLine("Manual Price ($" & line.ManualPrice & ") applied")
+					line.PricedOK = YesNoType.Yes
+					line.LineTotal = line.ManualPrice
+
+					' A manual price is added to SubTotal only when neither the consignment
+					' nor the charge override flag is set.
+					If typCalcClsConsignment.OverrideSubTotal = YesNoType.No And typCalcClsConsignment._ChargeOverrideSubtotal = YesNoType.No Then
+						typCalcClsConsignment.SubTotal += line.ManualPrice
+					End If
+				Next
+
+				typCalcClsConsignment.ConsignmentLines = lstCnLines.ToArray
+
+				SetConsignmentExtraCharges(typCalcClsConsignment, typLineChargeDetail, strFuelLevyMessage)
+				SetConsignmentRoundedTotals(typCalcClsConsignment)
+
+				' Minimums are applied to the rounded totals, before the fuel levy is
+				' calculated.
+				SetConsignmenMinimumCharges(typCalcClsConsignment, strFuelLevyMessage)
+
+				' Calculate Fuel Levy
+				clsTransportPricingCommon.CalculateFuelLevy(_typConnection, typCalcClsConsignment, _typFuelLevyCode, _typCalc)
+
+				' Get the parameter value
+				If clsExtraCharge.Is_FuelLevy_ApplyToMin(_typConnection) Then
+					' The minimum is applied a second time after the fuel levy only when the
+					' fuel levy applies to the minimum.
+					SetConsignmenMinimumCharges(typCalcClsConsignment, strFuelLevyMessage)
+				End If
+				' Re-aggregation is done only when no manual lines exist. With manual lines,
+				' SubTotal keeps the manual prices added above.
+				If lstDoc_With_ManualPriceLines.Count = 0 Then SetConsignmentAggregateSubTotal(typCalcClsConsignment)
+
+				For Each typCurrentPrcCode As clsNewPricingCodeVariables In _lstMainPricingCodes
+					clsTransportPricingCommon.InsertSummaryGeographyDescription(typCalcClsConsignment, typCurrentPrcCode, _typConnection, _lstMainPricingCodes.Count > 1)
+				Next
+
+				'	Handling of Consignment Pricing Status
+				SetConsignmentPricingStatus(typCalcClsConsignment)
+
+				'Handling of Consignment Pricing Triggers: Financial Exceptions
+				clsTransportPricingCommon.SetConsignmentFinancialStatus(typCalcClsConsignment, _typConnection)
+
+				' Handling of Consignment Pricing Triggers: Financial Exceptions, and other Pricing Alerts
+				SetConsignmentPricingAlerts(typCalcClsConsignment, strFuelLevyMessage)
+
+				SetConsignmentPricingOverrideResult(typCalcClsConsignment)
+
+				' Revert back to original commodity
+				RevertCommodity(typCalcClsConsignment)
+
+				' Apportion the Consolidation
+				If typCalcClsConsignment.Customer.AllowConsolidatedPricing = YesNoType.Yes Then
+					If typCalcClsConsignment.ConsolidatedPricingFlag = YesNoType.Yes Then
+						ApportionConsolidatedConsignmentPricing(typCalcClsConsignment, typOldConsignment)
+					End If
+				End If
+
+				' The revenue sum is taken after apportioning. Revenue lines are rebuilt when
+				' the subtotal changed, the revenue is marked incomplete, or the lines sum to
+				' zero while the subtotal does not. This happens only when priced OK.
+				Dim decTotalSumRevenueLines As Decimal = typCalcClsConsignment.RevenueLines.Sum(Function(r) r.Amount)
+				' NR-8471 - Add condition that ignores zero-total revenues, unless all revenue lines are zero and it cannot be decided otherwise
+				If typCalcClsConsignment._UseRevenueLines And
+					   (decOriginalSubTotal <> typCalcClsConsignment.SubTotal OrElse typCalcClsConsignment.RevenueIncompleteFlag = YesNoType.Yes OrElse
+					   (decTotalSumRevenueLines = 0 And typCalcClsConsignment.SubTotal <> 0)) _
+					   And typCalcClsConsignment.PricedOK Then
+
+					' Allow for the BulkReprice method as a simple Function
+					If typCalcClsConsignment._BulkRepriceConsignment = True Then
+						' Bulk repricing does not build revenue lines here. It only flags them
+						' incomplete.
+						typCalcClsConsignment.RevenueIncompleteFlag = YesNoType.Yes
+					Else
+						typCalcClsConsignment.RevenueLines = GetConsignmentRevenueList(typCalcClsConsignment, htblLinesByPrcCode)
+					End If
+				End If
+			Next
+
+			' True is returned only when every consignment finishes without an exception.
+			Calculate = True
+		Catch ex As Exception
+			_typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+			' Revert back to original commodity
+			RevertCommodity(typConsignment)
+			Calculate = False
+		End Try
+
+	End Function
+
+	''' <summary>
+	''' bSkipEntry is only ever set to True here, so the caller must start it at False. The
+	''' checks depend on the consignment and the code, not on the line. When one matches, every
+	''' line gets the same message and the whole code is skipped.
+	''' </summary>
+	Private Sub CheckSkipCalculation(ByRef bSkipEntry As Boolean, typConsignment As cls_TMS_Consignment, typLineChargeDetail As cls_TMSPricingLineChargeDetail, typCurrentCode As clsNewPricingCodeVariables)
+		Try
+
+			Dim typLine As cls_TMS_ConsignmentLine
+			For lLine As Integer = 0 To typConsignment.ConsignmentLines.Length - 1
+
+				typLine = typConsignment.ConsignmentLines(lLine)
+
+				'Only calculate pickup and delivery charges for lines without them, or if its not an auto line addition
+				If (typCurrentCode.eInternalPricingEnum = enumInternalPricingCode.TMSTransferPickup) And (typConsignment.AutoPickup = YesNoType.Yes) Then
+					typLine.CalcDescription.AppendLine(_typConnection.chlHandler.GetMLMessage("clsTransportPricing_GeneralFreight_2"))
+					typLine.PricedOK = YesNoType.Yes
+					' _CommodityDetail is indexed by line position, so it must hold at least
+					' as many entries as the consignment has lines.
+					typLineChargeDetail._CommodityDetail(lLine) = New cls_ConsignmentLineCommodityChargeDetail
+					bSkipEntry = True
+				End If
+				If (typCurrentCode.eInternalPricingEnum = enumInternalPricingCode.TMSTransferDelivery) And (typConsignment.AutoDelivery = YesNoType.Yes) Then
+					typLine.CalcDescription.AppendLine(_typConnection.chlHandler.GetMLMessage("clsTransportPricing_GeneralFreight_1"))
+					typLine.PricedOK = YesNoType.Yes
+					typLineChargeDetail._CommodityDetail(lLine) = New cls_ConsignmentLineCommodityChargeDetail
+					bSkipEntry = True
+				End If
+
+
+				If (typCurrentCode.eInternalPricingEnum = enumInternalPricingCode.TMSTransfer) And typConsignment.PickupDepotID = typConsignment.DeliveryDepotID Then
+					typLine.CalcDescription.AppendLine(_typConnection.chlHandler.GetMLMessage("clsTransportPricing_GeneralFreight_4"))
+					typLine.PricedOK = YesNoType.Yes
+					typLineChargeDetail._CommodityDetail(lLine) = New cls_ConsignmentLineCommodityChargeDetail
+					bSkipEntry = True
+				End If
+
+				' Zero-cost and status skips keep the existing commodity detail. The transfer
+				' skips above replace it.
+				If typConsignment.ZeroCostConsignment = YesNoType.Yes Then
+					typLine.CalcDescription.AppendLine(_typConnection.chlHandler.GetMLMessage("clsTransportPricing_GeneralFreight_6"))
+					typLine.PricedOK = YesNoType.Yes
+					bSkipEntry = True
+				End If
+
+				If clsParamVar.GetEnum(_typConnection, "CONSIGN_OPER_STATUS", typConsignment.PhysicalStatusID, ReturnTypes.MLText, False) = 14 AndAlso (typCurrentCode.eInternalPricingEnum = enumInternalPricingCode.TMSTransfer Or typCurrentCode.eInternalPricingEnum = enumInternalPricingCode.TMSTransferDelivery) Then
+					typLine.CalcDescription.AppendLine(_typConnection.chlHandler.GetMLMessage("clsTransportPricing_GeneralFreight_7"))
+					typLine.PricedOK = YesNoType.Yes
+					bSkipEntry = True
+				End If
+
+			Next		 ' Next Line
+
+		Catch ex As Exception
+			_typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+		End Try
+
+	End Sub
+
+End Class 

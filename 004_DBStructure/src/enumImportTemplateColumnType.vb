@@ -1,0 +1,249 @@
+''' <summary>
+''' Column types an import template can map a spreadsheet column to. Every member has an explicit
+''' number, so adding or reordering members never shifts the others. Renumbering an existing member
+''' changes what any integer already holding the old value refers to.
+''' </summary>
+Public Enum enumImportTemplateColumnType
+    ''' <summary>
+    ''' Zero is the value an unassigned variable of this type holds, so it doubles as "not mapped".
+    ''' </summary>
+    Unknown = 0
+    DebtorCode = 10
+    DebtorName = 11
+    PrincipalCode = 12
+    PrincipalName = 13
+    CustomerGroupCode = 14
+    CustomerGroupDesc = 15
+    ChargeTypeCode = 16
+    ChargeTypeDesc = 17
+    CreditorCode = 20
+    CreditorName = 21
+    CarrierCode = 25
+    CarrierDesc = 26
+    SubcontractorCode = 30
+    SubcontractorDesc = 31
+    CommodityCode = 40
+    CommodityDesc = 41
+    BinClass = 43
+    UnitOfMeasureCode = 50
+    UnitOfMeasureDesc = 51
+    UnitOfMeasureShortDesc = 52
+    UnitOfMeasureTypeCode = 53
+    SenderReceiver = 54
+    Sender = 55
+    Receiver = 56
+    ''' <summary>
+    ''' Product fields start at 100, and the gaps between groups leave room for new members without
+    ''' renumbering.
+    ''' </summary>
+    ProductCode = 100
+    ProductShortDesc = 101
+    ProductLongDesc = 102
+    ProductGroupCode = 103
+    ProductGroupDesc = 104
+    ProductTypeCode = 105
+    ProductTypeDesc = 106
+    ProductStyleCode = 107
+    ProductStyleDesc = 108
+    ProductStorageProdGroup = 109
+    ProductUOMPurchase = 150
+    ProductUOMStorage = 155
+    ProductUOMSales = 160
+    ProductUOMShipping = 161
+    ProdPackSize = 165
+    ProdTaxCode = 166
+    ProdTraceability = 167
+    ProdCostPrice = 168
+    ProdFIFOAlertDays = 169
+    ProdNonInventory = 170
+    ProdNonSale = 171
+    ProdMakeItem = 172
+    ProdBuyItem = 173
+    ProdAlwaysPackaged = 174
+    ProdPreventMixed = 175
+    ProdWastage = 176
+    ProdShelfLifeUnit = 177
+    ProdShelfLifeNumber = 178
+    ProdNotes = 179
+    ProdCreationDate = 180
+    ProdSaleable = 181
+    ProdUOMCostPrice = 182
+    ProdUOMDescription = 183
+    ProdDG_Class = 200
+    ProdDG_SubClass = 201
+    ProdDG_UNID = 202
+    ProdDG_Shipping = 203
+    ProdDG_PackGroup = 204
+    ProdDG_EPG = 205
+    ProdDG_PackUOM = 206
+    ProdDG_FlashPoint = 207
+    ProdDG_Hazchem = 208
+    ProdDG_IMDG = 209
+    ProdDG_ProtCode = 210
+    ProdDG_Poison = 211
+    ProdDG_Container = 212
+    ProdStorageFreeDays = 250
+    ProdStorageLocationType = 251
+    ProdScanType_In = 270
+    ProdScanType_Mvt = 271
+    ProdScanType_Count = 272
+    ProdScanType_Out = 273
+    SerialBatchLength = 274
+    ProdLength = 300
+    ProdWidth = 301
+    ProdHeight = 302
+    ProdVolume = 303
+    ProdWeight = 304
+    ProdMinFillWeight = 310
+    ProdMaxFillWeight = 311
+    ProdTargetWeight = 312
+    ProdDeclaredWeight = 313
+    ProdBarcode = 320
+    ProdGTINBarcode = 321
+    ProdSKUCode = 325
+    ProdListPrice = 330
+    ProdListPriceDate = 331
+    ''' <summary>
+    ''' The three alternate unit blocks are not evenly spaced. ALT2 is ALT1 plus 50 throughout. ALT3
+    ''' is ALT1 plus 100 only up to DeclaredWeight (368 to 468). From Barcode on, ALT3 is ALT1 plus
+    ''' 110 (370 to 480), so match ALT3 members by name rather than by adding an offset.
+    ''' </summary>
+    ALT1_UOMCode = 350
+    ALT1_ConversionQty = 351
+    ALT1_UOMDescription = 352
+    ALT1_Length = 355
+    ALT1_Width = 356
+    ALT1_Height = 357
+    ALT1_Volume = 358
+    ALT1_Weight = 359
+    ALT1_MinFillWeight = 365
+    ALT1_MaxFillWeight = 366
+    ALT1_TargetWeight = 367
+    ALT1_DeclaredWeight = 368
+    ALT1_Barcode = 370
+    ALT1_GTINBarcode = 371
+    ALT1_SKUCode = 372
+    ALT1_ListPrice = 375
+    ALT1_ListPriceDate = 376
+    ALT1_CostPrice = 377
+    ALT1_Saleable = 380
+    ALT1_IsAltSalesUOM = 381
+    ALT1_CommodityCode = 382
+    ALT2_UOMCode = 400
+    ALT2_ConversionQty = 401
+    ALT2_UOMDescription = 402
+    ALT2_Length = 405
+    ALT2_Width = 406
+    ALT2_Height = 407
+    ALT2_Volume = 408
+    ALT2_Weight = 409
+    ALT2_MinFillWeight = 415
+    ALT2_MaxFillWeight = 416
+    ALT2_TargetWeight = 417
+    ALT2_DeclaredWeight = 418
+    ALT2_Barcode = 420
+    ALT2_GTINBarcode = 421
+    ALT2_SKUCode = 422
+    ALT2_ListPrice = 425
+    ALT2_ListPriceDate = 426
+    ALT2_CostPrice = 427
+    ALT2_Saleable = 430
+    ALT2_IsAltSalesUOM = 431
+    ALT2_CommodityCode = 432
+    ALT3_UOMCode = 450
+    ALT3_ConversionQty = 451
+    ALT3_UOMDescription = 452
+    ALT3_Length = 455
+    ALT3_Width = 456
+    ALT3_Height = 457
+    ALT3_Volume = 458
+    ALT3_Weight = 459
+    ALT3_MinFillWeight = 465
+    ALT3_MaxFillWeight = 466
+    ALT3_TargetWeight = 467
+    ALT3_DeclaredWeight = 468
+    ALT3_Barcode = 480
+    ALT3_GTINBarcode = 481
+    ALT3_SKUCode = 482
+    ALT3_ListPrice = 485
+    ALT3_ListPriceDate = 486
+    ALT3_CostPrice = 487
+    ALT3_Saleable = 490
+    ALT3_IsAltSalesUOM = 491
+    ALT3_CommodityCode = 492
+    WarehouseCode = 500
+    WarehouseDesc = 501
+    ServiceCode = 510
+    ServiceDesc = 511
+    ServiceCodeTypeCode = 512
+    ServiceCodeTypeDesc = 513
+    PackageTypeCode = 515
+    PackageTypeDesc = 516
+    DepotFromCode = 600
+    DepotFromName = 601
+    DepotToCode = 605
+    DepotToDesc = 606
+    LoadTypeCode = 610
+    LoadTypeDesc = 611
+    VehicleTypeCode = 615
+    VehicleTypeDesc = 616
+    RouteCode = 620
+    RouteDesc = 621
+    DriverCode = 625
+    DriverDesc = 626
+    ExtraCharge = 627
+    OverDimensionType = 628
+    ''' <summary>
+    ''' Rate card pricing and break fields start at 1000, above all master data codes.
+    ''' </summary>
+    Basic_Charge = 1000
+    Cubic_Conversion = 1001
+    MinimumCharge = 1002
+    ChargePerEachitem = 1003
+    EffectiveDate = 1004
+    ExpiryDate = 1005
+    ReviewDate = 1006
+    QtyBreakTextFrom = 1007
+    QtyBreakTextTo = 1008
+    QtyBreakNumericFrom = 1009
+    QtyBreakNumericTo = 1010
+    FlatOrCumulative = 1011
+    ValueAddingType = 1012
+    FromPUDAreaCode = 1020
+    ToPUDAreaCode = 1030
+    ChargeZoneCode = 1040
+    ChargeZoneDesc = 1041
+    PricingItemCode = 1042
+    PricingItemDesc = 1043
+    FromDeliveryZoneCode = 1050
+    ToDeliveryZoneCode = 1060
+    SubcontractorZoneCode = 1065
+    SubcontractorZoneDesc = 1066
+    SubcontractorChargeAccount = 1067
+    PricingCalcMethod = 1070
+    TotalCubicRange = 1080
+    TotalItemRange = 1082
+    FreightTypeCode = 1085
+    FreightTypeDesc = 1086
+    TransportModeCode = 1090
+    TransportModeDesc = 1091
+    Rate_Per_Unit = 1100
+    Rate_Fixed_Price = 1101
+    MaximumQty = 1110
+    MaximumQtyType = 1111
+    Comments = 1112
+    ''' <summary>
+    ''' Rate card header fields sit from 10000, clear of every other range.
+    ''' </summary>
+    Ratecard_Type = 10000
+    Ratecard_Break = 10001
+    Ratecard_Filter = 10002
+    Ratecard_ItemNo = 10003
+    Ratecard_Name = 10004
+    Ratecard_Number = 10005
+    Ratecard_RunRate = 10006
+    Ratecard_Source = 10007
+    Ratecard_Service = 10008
+    Ratecard_Return_Reciprocal = 10009
+    Ratecard_Band = 10010
+End Enum

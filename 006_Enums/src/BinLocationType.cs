@@ -1,0 +1,13 @@
+/// <summary>
+/// No member is 0, so default(BinLocationType) is not a named location type.
+/// </summary>
+public enum BinLocationType
+{
+    Receipt = 1,
+    Dispatch = 2,
+    Storage = 3,
+    Transit = 4,
+    WorkInProgress = 5,
+    CrossDock = 6,
+    DropShip = 7,
+}

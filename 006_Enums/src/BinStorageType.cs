@@ -1,0 +1,9 @@
+/// <summary>
+/// Undefined = 0 is what default(BinStorageType) and uninitialised fields give.
+/// </summary>
+public enum BinStorageType
+{
+    Undefined = 0,
+    Racking = 1,
+    BlockStacked = 2,
+}

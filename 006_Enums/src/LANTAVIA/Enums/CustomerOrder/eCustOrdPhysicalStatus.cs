@@ -1,0 +1,20 @@
+namespace LANTAVIA.Enums.CustomerOrder;
+
+public enum eCustOrdPhysicalStatus
+{
+    /// <summary>
+    /// Numbers are not in process order: InTransit is 9, after Delivered and Cancelled, so do not
+    /// compare statuses by value to judge progress.
+    /// </summary>
+    Entered             =  1,
+    Confirmed           =  2,
+    PickJobGenerated    =  3,
+    PartPicked          =  4,
+    Picked              =  5,
+    Despatched          =  6,
+    Delivered           =  7,
+    Cancelled           =  8,
+    InTransit           =  9,
+    Exception           =  10,
+    Merged              =  11
+}

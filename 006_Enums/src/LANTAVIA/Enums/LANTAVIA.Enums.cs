@@ -1,0 +1,1393 @@
+using System;
+
+namespace LANTAVIA.Enums
+{
+    /// <summary>
+    /// Members are grouped by prefix in name only. The numbers follow the order of addition, so FTP
+    /// actions sit at 1 to 3 and 15 to 18, and again at 21 to 22.
+    /// </summary>
+    public enum EnumActionType
+    {
+        None = 0,
+        FTP_Upload = 1,
+        FTP_Download = 2,
+        FTP_File_Delete = 3,
+        Email_GetEmail = 4,
+        Email_SendEmail = 5,
+        File_Zip = 6,
+        File_Unzip = 7,
+        File_Copy = 8,
+        File_Move = 9,
+        File_Delete = 10,
+        Folder_Create = 11,
+        Folder_Delete = 12,
+        WebServices_Post = 13,
+        WebServices_Get = 14,
+        FTP_Folder_Delete = 15,
+        FTP_File_Move = 16,
+        FTP_Folder_Move = 17,
+        FTP_Folder_Create = 18,
+        File_Execute = 19,
+        Email_ExtractAttachment = 20,
+        FTP_Download_And_Remove = 21,
+        FTP_Upload_And_Save = 22,
+    }
+
+    /// <summary>
+    /// No member is 0, so default(EnumAuditLog_Action) is not a valid action. Members are numbered
+    /// in the order they were added, not by kind. Add new ones at the end with a new number.
+    /// </summary>
+    public enum EnumAuditLog_Action
+    {
+        Entry = 1, //Entry/New Record
+        Edit = 2, //Edit Record
+        View = 3, //View REcord
+        Delete = 4, //Delete Record
+        Print = 5,
+        Export = 6,
+        OpenForm = 7, //Open a Form
+        CloseForm = 8, //Close a Form
+
+        Cancel = 9,
+        Void = 10,
+        Reinstate = 11,
+        Create_Journal = 12,
+        Preview_Journal = 13,
+        Cancel_Journal = 14,
+        Approve = 15,
+        Open = 16,
+        Closed = 17,
+        Change_Status = 18,
+        Cancel_Posted_Journal = 19,
+        Allocated_To_Scanners = 20,
+        Pick_Job_Completed = 21,
+        Despatched = 22,
+        Delivered = 23,
+        ReverseDespatched = 24,
+        RePrint = 25,
+        UnAllocatedToScanners = 26,
+        ReversePick = 27,
+        AddedToBulkPick = 28,
+        RemovedFromBulkPick = 29,
+        Pick_Job_Generated = 30,
+        LabelVerification = 31,
+        FullDatabaseRefresh = 32,
+        ClearUpdateQueue = 33,
+        ReverseReceipt = 34,
+        EditReceived = 35,
+        Received = 36,
+        Email = 37,
+
+        PODSignOnGlass = 38,
+        PODManual = 39,
+    }
+
+    public enum EnumCRMEmailType
+    {
+        Reminder = 1,
+    }
+
+    public enum EnumConsignmentEmailType
+    {
+        ForDepot = 1,
+        ForWebUser = 2,
+        ForWebUser_Quote = 3,
+        ForWebUser_ConnoteChanged = 4,
+        ForDebtor = 5,
+        ForActualsDifferent = 6,  // Email sent to Office Administrator alerting them that an actual freight charge is different from the quote freight charge
+    }
+
+    public enum EnumConsignmentExtraChargesTable
+    {
+        ConsignmentExtraCharges = 1,
+        ConsignmentTemplateExtraCharges = 2,
+    }
+
+    public enum EnumConsignmentLineTable
+    {
+        ConsignmentLine = 1,
+        ConsignmentTemplateLine = 2,
+    }
+
+    public enum EnumCostDiplayMethod
+    {
+        LastLandedCost = 1,
+        LastPurchaseCost = 2,
+    }
+
+    public enum EnumDomesticInternational
+    {
+        Domestic = 1,
+        International = 2,
+    }
+
+    /// <summary>
+    /// Values come in blocks: 1 to 65 cover documents and consignment alerts, 100 to 104 customer
+    /// order notifications, 200 to 203 stock order notifications, 300 to 301 manifests, and 9020
+    /// creditor payment hold. Put new members in the matching block without reusing a number.
+    /// </summary>
+    public enum EnumEmailAndExportType
+    {
+        Unknown = 0,
+        Invoice = 1,
+        CreditNotes = 2,
+        DebtorStatement = 3,
+        Consignment_ForDepot = 4,
+        Consignment_ForWebUser = 5,
+        ServiceInvoice = 6,
+        PurchaseOrder = 7,
+        PurchaseForecast = 8,
+        PurchaseCredit = 9,
+        Remittance = 10,
+        Consignment_ForWebUser_ConnoteChanged = 11,
+        PalletLoad = 12,
+        CRM_Notes = 13,
+        CreditorInvoice = 14,
+        SubcontractorPayment = 15,
+        CustomerOrder = 16,
+        SupportNote_NewEntry = 17,
+        SupportNote_Overdue = 18,
+        SupportNote_Closed = 19,
+        CustomerOrderCancelled = 20,
+        ServiceCreditNote = 21,
+        DataWizardReport = 22,
+        DataWizardForm = 23,
+        PreDeliveryConfirmation = 24,
+        CustomerOrderImportExceptions = 25,
+        SalesOrderQuote = 26,
+        ProFormaInvoice_SalesQuote = 27,
+        ProFormaInvoice_SalesOrder = 28,
+        Consignment_POD = 29,
+        RejectedCustomerOrder = 30,
+        PickupNotification = 31,
+        StockOrder = 32,
+        Consignment_ForDebtor = 33,
+        ConsignPreDelivery = 34,
+        ManifestNonScannedConsignmentAlert = 35,
+        Consignment_AuditLog = 36,
+        Consignment_InTransit_Alert = 37,
+        Document_Template = 38,
+        Consignment_Pickup_InTransit_Alert = 39,
+        ConsignInvoiceCustSummary = 40,
+        Consignment_Created_Alert = 41,
+        Consignment_PickupsDeliveriesStarted_Alert = 42,
+        Consignment_NextJob_Alert = 43,
+        Manifest_With_Consignments = 44,
+        StockOrderQA = 45,
+        PurchaseOrderReceiptFulfilledSalesOrders = 46,
+        Consignment_ForActualsDifferent = 47,
+        Notification_ConsignmentCreated = 48, // New - Created, ready for pickup
+        Notification_AddedToLocalManifestForPickup = 49, // New = Added to Loc Man for Pickup
+        Notification_InTransitToPickup = 50, // New - In Transit For Pickup
+        Notification_PickupAcknowledgedOnPDA = 51, // Pickup Acknowledged by PDA
+        Notification_DriverArrivedAtPickupLocation = 52, // Driver Arrived at Pickup Location
+        Notification_PickupCompleted = 53, // Pickup Completed
+        Notification_UnableToPickup = 54, // Unable to Pickup
+        Notification_AddedToLineHaulManifest = 55, // New - Added to Line Haul
+        Notification_ScannedOntoLinehaulManifest = 56, // Scanned onto Linehaul Manifest
+        Notification_ScannedIntoDepot = 57, // Scanned into Depot
+        Notification_AddedToLocalManifestForDelivery = 58, // Added to Local Manifest for Delivery
+        Notification_ScannedOntoLocalManifest = 59, // Scanned onto Local Manifest
+        Notification_InTransitForDelivery = 60, // In Transit for Delivery
+        Notification_DriverArrivedAtDeliveryLocation = 61, // Driver Arrived at Delivery Location
+        Notification_DeliveryCompleted = 62, // Delivery Completed
+        Notification_UnableToDeliver = 63, // Unable to Deliver
+        Consignment_Quote_Created_Alert = 64, // Consignment Quote Created Alert
+        Consignment_Quote_To_Customer = 65, // Consignment Quote is Emailed
+
+        Notification_CustomerOrderCreated = 100,
+        Notification_CustomerOrderAllocatedForPicking = 101,
+        Notification_CustomerOrderPicked = 102,
+        Notification_CustomerOrderDespatched = 103,
+        Notification_CustomerOrderCompleted = 104,
+
+        Notification_StockOrderCreated = 200,
+        Notification_StockOrderPickedUp = 201,
+        Notification_StockOrderReceipted = 202,
+        Notification_StockPutaway = 203,
+
+        ManifestSPA = 300,
+        ManifestToDriver = 301,
+
+        CreditorPaymentHold = 9020,
+    }
+
+    /// <summary>
+    /// Many names here match EnumEmailAndExportType and EnumEmailLogRunType but carry different
+    /// numbers. For example, PalletLoad is 13 here, 12 there and 8 in the run type. Map by name,
+    /// never by casting the number.
+    /// </summary>
+    public enum EnumEmailLogDetailRunType
+    {
+        None = 0,
+        Consignment = 1,
+        Manual_CreditNotes = 2,
+        Manual_Invoice = 3,
+        SalesOrder = 4,
+        PurchaseOrder = 5,
+        Statement = 6,
+        WMS_Invoice = 7,
+        ConsignmentNote = 8,
+        Invoice = 9,
+        PurchaseForecast = 10,
+        PurchaseCredit = 11,
+        RemittanceAdvice = 12,
+        PalletLoad = 13,
+        CRM_Notes = 14,
+        CreditorInvoice = 15,
+        SubcontractorPayment = 16,
+        CustomerOrder = 17,
+        SupportNote = 18,
+        CustomerOrderCancelled = 19,
+        DataWizardReport = 20,
+        DataWizardForm = 21,
+        PreDeliveryConfirmation = 22,
+        CustomerOrderImportExceptions = 23,
+        SalesOrder_Quote = 24,
+        ProFormaInvoice_SalesQuote = 25,
+        ProFormaInvoice_SalesOrder = 26,
+        Consignment_POD = 27,
+        PickupNotification = 28,
+        RejectedCustomerOrder = 29,
+        StockOrder = 30,
+        ConsignPreDelivery = 31,
+        ManifestConsignmentNonScannedAlert = 32,
+        Consignment_AuditLog = 33,
+        Consignment_InTransit_Alert = 34,
+        Document_Template = 35,
+        Consignment_Pickup_InTransit_Alert = 36,
+        ConsignInvoiceCustSummary = 37,
+        ManifestWithConsignments = 38,
+        StockOrderQA = 39,
+        PurchaseOrderReceiptFulfilledSalesOrders = 40,
+        Notifications = 41,
+        ManifestSPA = 42,
+        ManifestToDriver = 43,
+        ConsignmentQuoteCreated = 44,
+        ConsignmentQuoteToCustomer = 45,
+    }
+
+    /// <summary>
+    /// The numbers do not follow the send lifecycle. Created is 7 and Pending is 4, so no code
+    /// should compare statuses with &lt; or &gt;.
+    /// </summary>
+    public enum EnumEmailLogDetailStatus
+    {
+        Send_Successful = 1,
+        Resend_Successful = 2,
+        Resend_Fail = 3,
+        Pending = 4,
+        Send_Fail = 5,
+        Manual_Complete = 6,
+        Created = 7,
+        Web_Pending = 8,
+        Cancel = 9,
+        CreateEmailFailed = 10,
+    }
+
+    /// <summary>
+    /// Numbers differ from EnumEmailLogDetailRunType for the same names, such as Notifications at
+    /// 39 here and 41 there.
+    /// </summary>
+    public enum EnumEmailLogRunType
+    {
+        Invoice = 1,
+        Statement = 2,
+        PurchaseOrder = 3,
+        Consignment = 4,
+        PurchaseForecast = 5,
+        PurchaseCredit = 6,
+        Remittance = 7,
+        PalletLoad = 8,
+        CRM_Notes = 9,
+        CreditorInvoice = 10,
+        SubcontractorPayment = 11,
+        CustomerOrder = 12,
+        SupportNote = 13,
+        CustomerOrderCancelled = 14,
+        DataWizard_Report = 15,
+        DataWizard_Form = 16,
+        PreDeliveryConfirmation = 17,
+        CustomerOrderImportExceptions = 18,
+        SalesOrder_Quote = 19,
+        ProFormaInvoice_SalesQuote = 20,
+        ProFormaInvoice_SalesOrder = 21,
+        Consignment_POD = 22,
+        PickupNotification = 23,
+        RejectedCustomerOrder = 24,
+        StockOrder = 25,
+        ConsignPreDelivery = 26,
+        ManifestConsignmentNonScannedAlert = 27,
+        Consignment_AuditLog = 28,
+        Consignment_InTransit_Alert = 29,
+        Document_Template = 30,
+        Consignment_Pickup_InTransit_Alert = 31,
+        ConsignInvoiceCustSummary = 32,
+        CONSIGNMENT_CREATED_ALERT = 33,
+        CONSIGNMENT_PICKUPSDELIVERIESSTARTED_ALERT = 34,
+        CONSIGNMENT_NEXTJOB_ALERT = 35,
+        ManifestWithConsignments = 36,
+        StockOrderQA = 37,
+        PurchaseOrderReceiptFulfilledSalesOrders = 38,
+        Notifications = 39,
+        ManifestSPA = 40,
+        Manifest = 41,
+        ConsignmentQuote = 42,
+    }
+
+    public enum EnumEmailLogStatus
+    {
+        Pending = 1,
+        InProgress = 2,
+        Complete = 3,
+        Fail = 4,
+        Incomplete = 5, //Incomplete - when all Email addresses are wrong
+    }
+
+    public enum EnumIntervalType
+    {
+        Day = 1,
+        Week = 2,
+        Month = 3,
+        Year = 4,
+    }
+
+    /// <summary>
+    /// ErrorOccured is 0, so an unset value reads as an error, not as Yes.
+    /// </summary>
+    public enum EnumIsOkToClosePeriod
+    {
+        ErrorOccured = 0,
+        Yes = 1,
+        No_ChildHasPeriodOpen = 2,
+        No_ThereIsJournalToBeSync = 3,
+    }
+
+    /// <summary>
+    /// Zero is Unknown and is the default, meaning no SMS has been sent.
+    /// </summary>
+    public enum EnumManifestSmsStatus
+    {
+        Unknown = 0,
+        ManifestNotifySent = 1,
+        ManifestNextJobSent = 2,
+        ManifestNextJobFailed = 3
+    }
+
+    /// <summary>
+    /// The names and values are the same as in eMatchingType. Keep both in step if either one
+    /// changes.
+    /// </summary>
+    public enum EnumMatchingType
+    {
+        NoBarcode = 0,
+        Matched = 1,
+        NoConsignment = 2,
+    }
+
+    /// <summary>
+    /// No ordering rule can be read from these numbers alone. Keep the existing values when
+    /// inserting a new method.
+    /// </summary>
+    public enum EnumPricingMethodPriority
+    {
+        ListPrice = 0,
+        ProductPriceLevel = 1,
+        CustomerPrice = 2,
+        SpecialPrice = 3,
+        VolumePrice = 4,
+        CustomerDiscountVolume = 5,
+        CustomerProductPricingVolume = 6,
+        PricingGroupDiscountVolume = 7,
+        PricingGroupPriceVolume = 8,
+        CostPlusPriceVolume = 9,
+        CustomerDiscountAreaVolume = 10,
+        CustomerProductPricingAreaVolume = 11,
+        PricingGroupDiscountAreaVolume = 12,
+        PricingGroupPriceAreaVolume = 13,
+        GroupSpecialPrice = 14,
+        GroupPercentageDiscount = 15,
+        PromotionPrice = 16,
+        SalesOrderLinePrice = 17,
+        ManualDiscount = 18,
+    }
+
+    /// <summary>
+    /// Print Request Document Type
+    /// </summary>
+    public enum EnumPrintRequestDocumentType
+    {
+        None = 0,
+        SalesOrderDespatch = 1, //Print Despatch Label
+        PalletLoad = 2, //Pallet Load Report
+        Consignment = 3, //Connote 440x440
+        PalletLabel = 4, //Print Pallet Label
+        SalesPickingSlip = 5, //Print Sales Picking Slip
+        CustomerOrder = 6, // cReport.CUSTOMERORDER (Print Customer Order)
+        ConsignmentLabel = 7, // cReport.CONSIGNMENT_LABEL (Consignment(A6-100x150)
+        CustomerOrderDespatch = 8, // cReport.CUSTOMER_ORDER_DESPATCH (PDF Docket Combination Despatch-DeliveredToAdd.)
+        CustOrdBulkPickConsignLabels = 9,    // cReport.CUSTOMERORDER_BULKPICK_CONSIGN_LABELS (Bulk Pick Consignment Labels (PDF format))
+        CustOrdDocumentStorageThirdPartyInvoice = 10,   // cReport.CUSTOMERORDER_DOCUMENTSTORAGE_THIRDPARTY_INVOICE
+        Manifest = 11,    // cReport.MANIFEST 
+        CustOrderBulkPickSlip = 12, // cReport.CUSTOMER_ORDER_BULKPICK_SLIP
+        CustomerOrderDespatchLabel = 13, // Customer Order Transport Docket Label
+        CustomerOrderEPGDocuments = 14, // EPG Document
+        StockOrderReceiptLabels = 15, // Stock order labels at receipting
+        CustomerOrderDGDeclaration = 16, // Customer Order Dangerous Goods Declaration
+        TransportPackageLabel = 17, // Transport Package Label
+        CustomerOrderPickLabels = 18, // Customer Order Pick Labels
+        PalletLabelByPackageNumber = 19, // Print Pallet Label that is generated by Packages
+    }
+
+    /// <summary>
+    /// MonthToDate is 0, so an unset value means month to date.
+    /// </summary>
+    public enum EnumProductSalesToDateType
+    {
+        MonthToDate = 0,
+        YearToDate = 1
+    }
+
+    public enum EnumReturnValue
+    {
+        DefaultValue = 1,
+        Hide = 2,
+        Mandatory = 3
+    }
+
+    /// <summary>
+    /// Zero means the field is left out of the query, and it is also the default value.
+    /// </summary>
+    public enum EnumSearchSettings
+    {
+        OmitFromSearch = 0, //Do Not Include in Query
+        SearchOnlyWhenNonZero = 1, //Only if Non-Zero
+        SearchAlsoForZero = 2, //Also for Zero
+        SearchAlways = 3, //Always
+        SearchMultipleValuesAlways = 4, //Always Handle mulitple values
+    }
+
+    /// <summary>
+    /// Cancelled is 0, so an unset selection reads as cancelled, not as ALL.
+    /// </summary>
+    public enum EnumSelectionType
+    {
+        Cancelled = 0,
+        ALL = 1,
+        Matched = 2,
+        Unmatched = 3
+    }
+
+    public enum EnumSupportNoteEmailType
+    {
+        NewEntry = 1,
+        Overdue = 2,
+        Closed = 3
+    }
+
+    public enum EnumTransferType
+    {
+        Local_PC = 0,
+        FTP = 1,
+        WindowsNetwork = 2,
+        Email = 3,
+        WebServices = 4,
+    }
+
+    /// <summary>
+    /// The supervisor levels start at 10, leaving 1 to 9 unused. Normal is 0 and is the default.
+    /// </summary>
+    public enum EnumUserAuthenticationLevel
+    {
+        Normal = 0,
+        QualityAssuranceSupervisor = 10,
+        QualityAssuranceGeneral = 11,
+        POSManager = 12
+    }
+
+    public enum EnumVolumePricingType
+    {
+        Volume = 1,
+        AreaVolume = 2
+    }
+
+    public enum ErrorType
+    {
+        Error = 1,
+        Warning = 2
+    }
+
+    /// <summary>
+    /// Field Type
+    /// </summary>
+    public enum FieldType
+    {
+        Text = 1,
+        Numeric = 2,
+        Flag = 3,
+        BackColour = 4,
+        Password = 5,
+        Code = 6,
+        Description = 7,
+        DateField = 8,
+        ImageReference = 9,
+    }
+
+    /// <summary>
+    /// Generic Search Type
+    /// </summary>
+    public enum GenericSearchType_Types
+    {
+        ID = 1,
+        Code = 2,
+    }
+
+    /// <summary>
+    /// Generic Search Option
+    /// </summary>
+    public struct GenericSearch_OptionType
+    {
+        /// <summary>
+        /// Where to Search options
+        /// </summary>
+        public GenericWhereToSearch_Types WhereToSearch;
+
+        /// <summary>
+        /// SearchKey
+        /// </summary>
+        public System.String SearchKey;
+
+        /// <summary>
+        /// Search Type
+        /// </summary>
+        public GenericSearchType_Types SearchType;
+
+        /// <summary>
+        /// Sort By Type
+        /// </summary>
+        public GenericSortType_Types SortBy;
+
+        /// <summary>
+        /// Exclude this ID from the Search Results.
+        /// If Zero, then exclude nothing.
+        /// </summary>
+        public System.Int64 ExceptID;
+    }
+
+    /// <summary>
+    /// Generic Sort Type
+    /// </summary>
+    public enum GenericSortType_Types
+    {
+        ID = 1,
+        Code = 2,
+    }
+
+    public enum GenericWhereToSearch_Types
+    {
+        All_ML_Languages = 1,
+        All_ML_Languages_And_SystemDefaultLanguage = 2,
+        System_Default_Language_Only = 3,
+        Selected_ML_Language_Only = 4,
+        Selected_ML_Language_And_System_Default_Language = 5,
+    }
+
+    /// <summary>
+    /// Left is 0, so an unset alignment is Left.
+    /// </summary>
+    public enum HorizontalAlignment
+    {
+        Left = 0,
+        Right = 1,
+        Center = 2,
+    }
+
+    /// <summary>
+    /// Zero is NORMAL and is the default.
+    /// </summary>
+    public enum LANTAVIALicensingMode
+    {
+        NORMAL = 0,
+        TOUCHSCREEN = 1,
+        POS = 2,
+    }
+
+    /// <summary>
+    /// Records Found
+    /// </summary>
+    public enum RecordsFound
+    {
+        FOUND_ONE = 1,
+        FOUND_MANY = 2,
+        FOUND_NONE = 3,
+    }
+
+    /// <summary>
+    /// Values 1 to 23 run without gaps. Driver is the only member not in upper case, so any
+    /// name-based lookup must match its casing.
+    /// </summary>
+    public enum ReferenceType
+    {
+        CONSIGNMENT = 1,
+        PICKUPDELIVERYAREA = 2,
+        DEPOT = 3,
+        SENDERRECEIVER = 4,
+        BRANCH = 5,
+        DEBTOR = 6,
+        CREDITOR = 7,
+        WAREHOUSE = 8,
+        PROSPECT = 9,
+        WEBUSER = 10,
+        EMPLOYEE = 11,
+        USER = 12,
+        MANIFEST = 13,
+        CUSTOMERORDER = 14,
+        STOCKORDER =15,
+        STOCKRETURN = 16,
+        PURCHASEORDER = 17,
+        LOYALTYCUSTOMER=18,
+        SALESORDER = 19,
+        Driver = 20,
+        CN_RETURNREQUEST = 21,
+        CONSIGNMENT_QUOTE = 22,
+        PUT_AWAY = 23,
+    }
+
+    /// <summary>
+    /// Return Type
+    /// </summary>
+    public enum ReturnTypes
+    {
+        Code = 1,
+        Description = 2,
+        NumField1 = 4,
+        NumField2 = 5,
+        ID = 6,
+        NumField3 = 7,
+        NumField4 = 8,
+        NumField5 = 9,
+        FlagField1 = 10,
+        FlagField2 = 11,
+        FlagField3 = 12,
+        FlagField4 = 13,
+        FlagField5 = 14,
+        TextField1 = 15,
+        TextField2 = 16,
+        TextField3 = 17,
+        TextField4 = 18,
+        TextField5 = 19,
+        NumField6 = 20,
+        NumField7 = 21,
+        NumField8 = 22,
+        NumField9 = 23,
+        NumField10 = 24,
+        DateField1 = 25,
+        DateField2 = 26,
+        DateField3 = 27,
+        DateField4 = 28,
+        DateField5 = 29,
+        TextField6 = 30,
+        TextField7 = 31,
+        TextField8 = 32,
+        TextField9 = 33,
+        TextField10 = 34,
+        FlagField6 = 35,
+        FlagField7 = 36,
+        FlagField8 = 37,
+        FlagField9 = 38,
+        FlagField10 = 39,
+
+        //Added Additional Num Field for Icon Number
+        NumField11 = 40,
+        NumField12 = 41,
+        NumField13 = 42,
+        NumField14 = 43,
+        NumField15 = 44,
+    }
+
+    /// <summary>
+    /// Route Type
+    /// </summary>
+    public enum RouteTypeEnum
+    {
+        Depot = 1,
+        Area = 2,
+        WayPoint = 3,
+    }
+
+    /// <summary>
+    /// Sort By Types
+    /// </summary>
+    public enum SearchParamDesc_SortByTypes
+    {
+        Param = 1,
+        Name = 2,
+    }
+
+    /// <summary>
+    /// Search Param Desc Type
+    /// </summary>
+    public enum SearchParamDesc_Types
+    {
+        ID = 1,
+        Param = 2,
+    }
+
+    /// <summary>
+    /// Values 1 to 19 match ReturnTypes for the same names, including the gap at 3. Changing one
+    /// enum alone breaks that match.
+    /// </summary>
+    public enum SearchParam_SortByTypes
+    {
+        Code = 1,
+        Description = 2,
+        NumField1 = 4,
+        NumField2 = 5,
+        ID = 6,
+        NumField3 = 7,
+        NumField4 = 8,
+        NumField5 = 9,
+        FlagField1 = 10,
+        FlagField2 = 11,
+        FlagField3 = 12,
+        FlagField4 = 13,
+        FlagField5 = 14,
+        TextField1 = 15,
+        TextField2 = 16,
+        TextField3 = 17,
+        TextField4 = 18,
+        TextField5 = 19,
+    }
+
+    /// <summary>
+    /// Type
+    /// </summary>
+    public enum SearchParam_Types
+    {
+        ID = 1,
+        Code_EqualTo = 2,
+        Code_SearchLIKE = 3,
+        Description = 4,
+        NumField1 = 5,
+        NumField2 = 6,
+        NumField3 = 7,
+        NumField4 = 8,
+        NumField5 = 9,
+        FlagField1 = 10,
+        FlagField2 = 11,
+        FlagField3 = 12,
+        FlagField4 = 13,
+        FlagField5 = 14,
+        Numfield6 = 15,
+        Numfield7 = 16,
+        Numfield8 = 17,
+        Numfield9 = 18,
+        Numfield10 = 19,
+    }
+
+    public enum SearchUserGroup_FunctionGroup_Types
+    {
+        UserGroupID = 1,
+        FunctionGroupID = 2,
+    }
+
+    public enum SearchUserGroup_SortByTypes
+    {
+        Code = 1,
+        Description = 2,
+    }
+
+    /// <summary>
+    /// User Group
+    /// </summary>
+    public enum SearchUserGroup_Types
+    {
+        ID = 1,
+        Code_Search_LIKE = 2,
+        Code_EqualTo = 3,
+        Description = 4,
+    }
+
+    /// <summary>
+    /// Sort By Type
+    /// </summary>
+    public enum SearchUser_OrderByTypes
+    {
+        ID = 1,
+        Username = 2,
+        Name = 3,
+    }
+
+    /// <summary>
+    /// Types
+    /// </summary>
+    public enum SearchUser_Types
+    {
+        Username = 1,
+        Name = 2,
+        Address = 3,
+        ID = 4,
+    }
+
+    public enum SearchUser_UserGroup_Types
+    {
+        UserID = 1,
+        UserGroupID = 2,
+    }
+
+    /// <summary>
+    /// Indicates whether a SyncConfig is valid or it has errors.
+    /// </summary>
+    public enum SyncConfigStatus
+    {
+        /// <summary>
+        /// Display text comes from DescriptionAttribute, so renaming a member does not change what
+        /// is shown, and editing the text does not change the member.
+        /// </summary>
+        [System.ComponentModel.Description("Valid")]
+        Valid = 0,
+
+        [System.ComponentModel.Description("Error")]
+        Error = 1,
+    }
+
+    /// <summary>
+    /// SyncConfig Type
+    /// </summary>
+    public enum SyncConfigType
+    {
+        [System.ComponentModel.Description("Param")]
+        Param = 0,
+
+        [System.ComponentModel.Description("Class")]
+        Class = 1,
+    }
+
+    /// <summary>
+    /// SyncConfig Status
+    /// </summary>
+    public enum SyncStatus
+    {
+        /// <summary>
+        /// This is the default value of the enum, so an unset status lands here.
+        /// </summary>
+        [System.ComponentModel.Description("Undefined")]
+        Undefined = 0, //Used by a generic filtering.
+
+        [System.ComponentModel.Description("Ready to sync")]
+        ReadyToSync = 1,
+
+        [System.ComponentModel.Description("Processing GET")]
+        ProcessingGet = 2,
+
+        [System.ComponentModel.Description("Processing POST")]
+        ProcessingPost = 3,
+
+        [System.ComponentModel.Description("Completed")]
+        Completed = 4,
+
+        [System.ComponentModel.Description("Waiting on dependants")]
+        WaitingDependants = 5,
+
+        [System.ComponentModel.Description("Partially Completed")]
+        PartiallyCompleted = 6,
+
+        [System.ComponentModel.Description("Errors")]
+        Error = 9,
+    }
+
+    public enum TableType
+    {
+        ItemsPallets = 1,
+        Items = 2,
+        Pallets = 3,
+        Weight = 4,
+        Volume = 5,
+    }
+
+    /// <summary>
+    /// Telephone is 0, so an unset type is Telephone.
+    /// </summary>
+    public enum TelephoneType
+    {
+        Telephone = 0,
+        Fax = 1,
+    }
+
+    /// <summary>
+    /// The names and values are the same as in TableType.
+    /// </summary>
+    public enum TotalType
+    {
+        ItemsPallets = 1,
+        Items = 2,
+        Pallets = 3,
+        Weight = 4,
+        Volume = 5
+    }
+
+    /// <summary>
+    /// _False is 0, so default(TrueFalseErrorType) reads as false, not as an error.
+    /// </summary>
+    public enum TrueFalseErrorType
+    {
+        _True = 1,
+        _False = 0,
+        _Error = -1
+    }
+
+    /// <summary>
+    /// _No is 0, so an unset value reads as No.
+    /// </summary>
+    public enum YesNoType
+    {
+        _Yes = 1,
+        _No = 0
+    }
+
+    /// <summary>
+    /// None is 1, not 0, so default(eAPIAuthorisationType) is not a named member.
+    /// </summary>
+    public enum eAPIAuthorisationType
+    {
+        None = 1,
+        Basic = 2,
+        Token = 3,
+    }
+
+    public enum eAssetProcessMode
+    {
+        Asset = 1,
+        Transfer = 2,
+        Depreciation = 3,
+        Disposal = 4
+    }
+
+    public enum eAssetTransactionType
+    {
+        Initial = 1,
+        Update = 2,
+        Disposal = 3,
+        Depreciation = 4,
+        Transfer = 5,
+        ReverseDisposal = 6
+    }
+
+    public enum eAssetValueSummaryType
+    {
+        Category = 1,
+        Product = 2,
+        Department = 3,
+        Location = 4,
+        GLLocation = 5,
+    }
+
+    public enum eBAS_PeriodStatus
+    {
+        OPEN = 1,
+        CLOSED = 2,
+    }
+
+    /// <summary>
+    /// Zero is None, which is also the default.
+    /// </summary>
+    public enum eBankType
+    {
+        None = 0,
+        CBA = 1,
+        ANZ = 2,
+        WBC = 3,
+        NAB = 4,
+        StGeorge = 5,
+        BendigoBank = 6,
+    }
+
+    /// <summary>
+    /// Zero is the default and means no option was chosen. The other three cover every mix of
+    /// reattempt and futile charge, except no reattempt with no charge.
+    /// </summary>
+    public enum eCNReattemptOption
+    {
+        NoOptionSelected = 0,
+
+        Reattempt_NoFutileCharge = 1,
+        Reattempt_FutileCharge = 2,
+        NoReattempt_FutileCharge = 3,
+    }
+
+    public enum eCNReturnDuplicateType
+    {
+        Collected = 1,
+        Futile = 2,
+    }
+
+    public enum eCRM_Status
+    {
+        Open = 0,
+        Closed = 1,
+    }
+
+    /// <summary>
+    /// Zero is Unknown and is the default, not a usable method.
+    /// </summary>
+    public enum eCombineImageMethod
+    {
+        Unknown = 0,
+        Horizontal = 1,
+        Vertical = 2,
+        Replace = 3,
+    }
+
+    /// <summary>
+    /// The values are PickCustOrder 1, PartPickCustOrder 21 and Despatch 3; no member has the value
+    /// 2.
+    /// </summary>
+    public enum eCustomerOrderStockAction
+    {
+        PickCustOrder = 1,
+
+        /// <summary>
+        /// The values are 1, 21 and 3, so they are not in sequence. Their numeric order does not
+        /// follow the pick-then-despatch order, and no code should compare them with &lt; or &gt;.
+        /// </summary>
+        PartPickCustOrder = 21,
+        Despatch = 3,
+    }
+
+    /// <summary>
+    /// Unspecified is -1, so 0 is not a member. An unset value is neither Unspecified nor a module.
+    /// </summary>
+    public enum eDataWizardModule
+    {
+        Unspecified = -1,
+        Transport = 1, //Formerly Transport Apps
+        WarehousingOnly = 2, //Formerly WHMS Apps
+        InventoryOnly = 3, //Formerly IMS 
+        CombinedWMSIMS = 4, //Formerly Hybrid Apps
+
+        Assets = 5,
+        CRM = 6,
+        Formulations = 7,
+        Manufacturing = 8,
+        lantaviaMobile = 9,
+        Purchasing = 10,
+        RepairsAndMaint = 11,
+        Finance = 12,
+    }
+
+    public enum eDepreciationMethod
+    {
+        Straight_Line = 1,
+        DoubleDeclining = 2,
+        Declining = 3,
+        SumOfYears = 4,
+        Manual = 5,
+    }
+
+    public enum eDepreciationType
+    {
+        Manual = 1,
+        Calculate = 2,
+        Both = 3,
+    }
+
+    public enum eDirectDebitRegisterStatus
+    {
+        Created = 0,
+        Cancelled = 1,
+    }
+
+    public enum eDirectoryType
+    {
+        DocumentTemplate = 1,
+        DocumentMaster = 2,
+        DriverDocuments = 3,
+        EmailTemplate = 4,
+        ConsignmentInvoiceDocument = 5,
+        ConsignmentScanFile = 6,
+        DocumentStorage = 7,
+        CNBarcodeScanFile = 8,
+        ServiceJobFile = 9,
+        IssueDocument = 10,
+        TmsXmlFileGenerated = 11,
+        CustomerOrderConfirmationFilePath = 12,
+        RemoteSupportType = 13,
+        AutoTaskImportedFiles = 14,
+        ConsignmentPhoto = 15,
+        QAPhoto = 16,
+        StockOrderPhoto = 17,
+        SalesOrderCarrierLabels = 18,
+        EventScanningPhoto = 19,
+        ConsignmentLabel = 20,
+    }
+
+    /// <summary>
+    /// Zero is None and is the default, so unset storage has no reference kind.
+    /// </summary>
+    public enum eDocumentStorageReferenceType
+    {
+        None = 0,
+        Product = 1,
+        SupplierProduct = 2,
+        Formula = 3,
+        MFG_BOM = 4,
+        MFG_Job = 5,
+        MFG_Routing = 6,
+        QA_Scale = 7,
+        CRM_Notes = 8,
+        Equipment = 9,
+        Debtor = 10,
+        Creditor = 11,
+        CreditorInvoice = 12,
+        ServiceJob = 13,
+        RMS_Record = 14,
+        Sales_Order = 15,
+        Debtor_Invoice = 16,
+        Issues = 17,
+        Customer_Order = 18,
+        Assets = 19,
+        Purchase_Order = 20,
+        Prompt_Payment = 21,
+        Stock_Order = 22
+    }
+
+    /// <summary>
+    /// Zero is Undefined and is the default.
+    /// </summary>
+    public enum eFD_DeliveryCondition
+    {
+        Undefined = 0,
+        Single_Basic = 1,
+        Double_Basic = 2,
+        Triple_Basic = 3,
+        Trailer = 4,
+        Single_Local = 5,
+        Single_UC = 6,
+        Transfer = 7,
+        Special = 8,
+    }
+
+    /// <summary>
+    /// Zero is Undefined and is the default.
+    /// </summary>
+    public enum eFD_OverallPricingMethod
+    {
+        Undefined = 0,
+        WorldGas = 1,
+        Picnic = 2,
+        FP = 3,
+        PTT = 4,
+    }
+
+    public enum eFTPAuthorisationType
+    {
+        UsernamePassword = 1,
+        Keyphrase = 2,
+    }
+
+    public enum eFieldValidationEvent
+    {
+        Save = 1,
+    }
+
+    public enum eFieldValidationType
+    {
+        Required = 1,
+        MaxLength = 2,
+        MinLength = 3,
+    }
+
+    /// <summary>
+    /// Bit flags stored in a long, so members can be combined with |. For example, IncludeAmounts |
+    /// IncludeInactive is 0x20 | 0x80 = 0xA0. Every new member needs its own unused bit, or it will
+    /// be read as a mix of others.
+    /// </summary>
+    [Flags]
+    public enum eGridContents : long
+    {
+        /// <summary>
+        /// Zero means no options are set. HasFlag(Default) is always true, so test for it with ==
+        /// instead.
+        /// </summary>
+        Default = 0x0000000000000000,
+
+        /// <summary>
+        /// Bits 0x1 to 0x8 are not assigned to any member, so the lowest flag in use is 0x10.
+        /// </summary>
+        IncludeAllTableTypeIDs = 0x0000000000000010,
+        IncludeAmounts = 0x0000000000000020,
+        IncludeCriteria = 0x0000000000000040,
+        IncludeInactive = 0x0000000000000080,
+        IncludeQtyToDisplay = 0x0000000000000100,
+        UseCombinedQtyFrom = 0x0000000000000200,
+        ExcludeOrderBySorting = 0x0000000000000400,
+        IncludePreviewUpdateFixedValue = 0x0000000000000800,
+        IncludeEffectiveDate = 0x0000000000001000,
+        HideMinimumValue = 0x0000000000002000,
+        IncludeNonSpecific = 0x0000000000004000,
+        IncludePreviewUpdatePerUnit = 0x0000000000008000,
+        IncludePreviewUpdateMinimum = 0x0000000000010000,
+    }
+
+    /// <summary>
+    /// Numbered by thousands: 1000s for EDI mappings and 2000s for IMP mappings.
+    /// </summary>
+    public enum eImportMappingType
+    {
+        EDI_SenderReceiver = 1001,
+        EDI_Debtor = 1002,
+        IMP_Debtor = 2001,
+    }
+    /// <summary>
+    /// LeftJoin is 0, so an unset join type is a left join, not None.
+    /// </summary>
+    public enum eJoinType
+    {
+        LeftJoin = 0,
+        InnerJoin = 1,
+        None = 2,
+    }
+    /// <summary>
+    /// Same members and values as EnumMatchingType.
+    /// </summary>
+    public enum eMatchingType
+    {
+        NoBarcode = 0,
+        Matched = 1,
+        NoConsignment = 2,
+    }
+
+    public enum eMenuItemSpacing
+    {
+        Relaxed = 0,
+        Comfortable = 1,
+        Balanced = 2,
+        Compact = 3,
+        UltraCompact = 4
+    }
+
+    /// <summary>
+    /// These run 1 to 7 in their own order and do not carry the form number, unlike ePNDType. Do
+    /// not cast between the two.
+    /// </summary>
+    public enum ePNDForm
+    {
+        PNDForm1a = 1,
+        PNDForm1aEx = 2,
+        PNDForm2 = 3,
+        PNDForm3 = 4,
+        PNDForm2a = 5,
+        PNDForm3a = 6,
+        PNDForm53 = 7,
+    }
+
+    /// <summary>
+    /// PND members carry the form number as their value, such as 53 for PND53. Values 1 and 4 to 52
+    /// are not members.
+    /// </summary>
+    public enum ePNDType
+    {
+        None = 0,
+
+        PND2 = 2,
+        PND3 = 3,
+        PND53 = 53,
+        PND54 = 54,
+    }
+
+    public enum ePOSAttributeReference
+    {
+        POS_Screen = 1,
+        POS_Group = 2,
+        POS_Product = 3,
+        POS_Function = 4,
+        POS_ProductGroup = 5,
+        POS_Grid = 6,
+        POS_Label = 7,
+        POS_Image = 8,
+        POS_Textbox = 9,
+        POS_TreeList = 10,
+    }
+
+    /// <summary>
+    /// Zero is NoChange, which is also the default, so a fresh object reports no pending change.
+    /// </summary>
+    public enum ePOSObjectState
+    {
+        NoChange = 0,
+        Insert = 1,
+        Update = 2,
+        Delete = 3
+    }
+
+    /// <summary>
+    /// The values start at 244 rather than 1. Keep them as they are, since the numbers themselves
+    /// carry meaning.
+    /// </summary>
+    public enum eParamRecordLockType
+    {
+        Param = 244,
+        ParamDesc = 245,
+    }
+
+    public enum ePricingCalculationMethod
+    {
+        WeightBased = 1,
+        ItemBased = 2,
+        ItemWeightBreak = 3,
+        CubicBased = 4,
+        DeadWeightOnly = 5,
+    }
+
+    public enum eProductCostType
+    {
+        PurchaseOrder = 1,
+        MFGCostUpdate = 2,
+        StockOrder = 3,
+        ManualEntry = 4,
+    }
+
+    public enum ePromoProdCalcType
+    {
+        WH_Product_Cust = 1,
+        Product_Cust = 2,
+        WH_Product_CustGroup = 3,
+        Product_CustGroup = 4,
+        WH_Product = 5,
+        Product = 6
+    }
+
+    public enum ePromoProdGroupCalcType
+    {
+        WH_ProdGroup_Cust = 1,
+        ProdGroup_Cust = 2,
+        WH_ProdGroup_CustGroup = 3,
+        ProdGroup_CustGroup = 4,
+        WH_ProdGroup = 5,
+        ProdGroup = 6
+    }
+
+    public enum ePromotionPriceType
+    {
+        SalesOrder = 1,
+        PurchaseOrder = 2
+    }
+
+    public enum ePromotionType
+    {
+        SupplyFree = 1,
+        Discount = 2,
+        SupplyAltProduct = 3
+    }
+
+    /// <summary>
+    /// Zero is Unknown and is the default, not a direction.
+    /// </summary>
+    public enum eReciprocalTypes
+    {
+        Unknown = 0,
+        FixedByConsignment = 1,
+        OppositeToConsignment = 2,
+        AnyDirection = 3
+    }
+}

@@ -1,0 +1,18 @@
+namespace LANTAVIA.Enums
+{
+    /// <summary>
+    /// Connection Status
+    /// </summary>
+    public enum EConnectStatusType
+    {
+        /// <summary>
+        /// Con_Status = 'C'
+        /// </summary>
+        Connected = 1,
+        
+        /// <summary>
+        /// Con_Status = 'D'
+        /// </summary>
+        Disconnected = 0
+    }
+}

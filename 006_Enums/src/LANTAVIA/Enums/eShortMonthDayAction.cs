@@ -1,0 +1,14 @@
+namespace LANTAVIA.Enums
+{
+    /// <summary>
+    /// FirstDayOfNextMonth is 10, not 4. Undefined (0) is what an unset field holds.
+    /// </summary>
+    public enum eShortMonthDayAction
+    {
+        Undefined = 0,
+        Skip = 1,
+        LastDay = 2,
+        SecondLastDay = 3,
+        FirstDayOfNextMonth = 10
+    }
+}

@@ -1,0 +1,26 @@
+using System;
+
+namespace LANTAVIA.Enums
+{
+    /// <summary>
+    /// Undefined (0) is what an unset field holds. The values 1 to 7 are interval kinds, 8 to 12
+    /// are single-run day rules, and 13 means no automatic schedule.
+    /// </summary>
+    public enum eTaskScheduleType
+    {
+        Undefined = 0,
+        IntervalSeconds = 1,
+        IntervalDailyRange = 2,
+        IntervalDOWRange = 3,
+        IntervalDOMRange = 4,
+        IntervalLastDOMRange = 5,
+        IntervalNamedDOMRange = 6,
+        IntervalLastNamedDOMRange = 7,
+        DayOfWeek = 8,
+        DayOfMonth = 9,
+        LastDayOfMonth = 10,
+        NamedDayOfMonth = 11,
+        LastNamedDayOfMonth = 12,
+        RunManuallyOnRequest = 13,
+    }
+}

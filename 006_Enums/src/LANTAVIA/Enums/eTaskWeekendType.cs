@@ -1,0 +1,15 @@
+namespace LANTAVIA.Enums
+{
+    /// <summary>
+    /// DoNotRun is 99, apart from the others. RunAsNormal (0) is what an unset field holds.
+    /// </summary>
+    public enum eTaskWeekendType
+    {
+        RunAsNormal = 0,
+        RunBefore = 1,
+        RunAfter = 2,
+        RunOnClosestWeekDay = 3,
+        RunOnWeekDayInMonth = 4,
+        DoNotRun = 99
+    }
+}

@@ -1,0 +1,12 @@
+namespace LANTAVIA.Enums
+{
+    public enum EValAdvText //enumNumValAdvText
+    {
+        /// <summary>
+        /// The values are stored, so keep them.
+        /// </summary>
+        EMPTY = 1,
+        NOTEXIST = 2,
+        BOTH = 3
+    }
+}

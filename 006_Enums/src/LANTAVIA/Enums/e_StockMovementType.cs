@@ -1,0 +1,12 @@
+namespace LANTAVIA.Enums
+{
+    /// <summary>
+    /// Starts at 1, so 0 has no name.
+    /// </summary>
+    public enum e_StockMovementType
+    {
+        MOVEMENT = 1,
+        TRANSFER = 2,
+        KIT_ASSEMBLY = 3
+    }
+}

@@ -1,0 +1,13 @@
+namespace LANTAVIA.Enums
+{
+    /// <summary>
+    /// Lower-case names are used as they stand. undefined is 0.
+    /// </summary>
+    public enum enumConsignmentBarcodeFormat
+    {
+        undefined = 0,
+        eParcel = 1,
+        tollipec = 2,
+        tollpriority = 3
+    }
+}

@@ -1,0 +1,12 @@
+namespace LANTAVIA.Enums
+{
+    /// <summary>
+    /// Unknown is 0, so an unset field reads as Unknown.
+    /// </summary>
+    public enum enumImportSaveErrorsFileType
+    {
+        Unknown = 0,
+        CSVForExcelOnly = 1,
+        FlatText = 2                // Stuff it into a csv - this typically does not cater for multiple lines in a single cell
+    }
+}

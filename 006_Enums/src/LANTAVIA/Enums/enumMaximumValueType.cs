@@ -1,0 +1,11 @@
+namespace LANTAVIA.Enums;
+
+public enum enumMaximumValueType
+{
+    /// <summary>
+    /// Zero is the default, so an unset value reads as Infinite.
+    /// </summary>
+    Infinite    = 0,
+    Limited     = 1,
+    Capped      = 2,
+}

@@ -1,0 +1,13 @@
+namespace LANTAVIA.Enums;
+
+public enum enumOverallDataType
+{
+    /// <summary>
+    /// Zero is the default for an unset field.
+    /// </summary>
+    Unknown = 0,
+    Text    = 1,
+    Number  = 2,
+    Date    = 3,
+    Binary  = 4,
+}

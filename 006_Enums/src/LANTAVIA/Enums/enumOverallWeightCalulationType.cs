@@ -1,0 +1,11 @@
+namespace LANTAVIA.Enums;
+
+public enum enumOverallWeightCalulationType
+{
+    /// <summary>
+    /// Zero is the default; neither weight basis is chosen.
+    /// </summary>
+    Undefined       = 0,
+    ByDeadWeight    = 1,
+    ByCubicWeight   = 2
+}

@@ -1,0 +1,11 @@
+namespace LANTAVIA.Enums;
+
+public enum enumRowName
+{
+    /// <summary>
+    /// No zero member; a default value names no row kind.
+    /// </summary>
+    GrandTotal = 1,
+    SubTotalRows = 2,
+    SubSubTotalRows = 3
+}

@@ -1,0 +1,18 @@
+namespace LANTAVIA.Enums;
+
+public enum enumSQLDataType
+{
+    /// <summary>
+    /// Zero means the SQL type is unknown.
+    /// </summary>
+    Unknown     = 0,
+    nVarChar    = 1,
+    nText       = 2,
+    bigInt      = 3,
+    decimalNumber = 4,
+    Int         = 5,
+    dateTime    = 6,
+    bit         = 7,
+    smallInt    = 8,
+    Binary      = 9,
+}

@@ -1,0 +1,20 @@
+/// <summary>
+/// Value 2 is skipped; the numbering runs from 1 through 15 with that one gap.
+/// </summary>
+public enum eBarcodeScanAction
+{
+    OntoManifest = 1,
+    IntoDepot = 3,
+    AuditScan = 4,
+    InboundScan = 5,
+    Delivery = 6,
+    Remove = 7,
+    NotDelivered = 8,
+    PickedUp = 9,
+    NotPickedUp = 10,
+    OnBoardForDelivery = 11,
+    CustDespatch = 12,
+    ConsignmentNoteScan = 13,
+    OntoTransportPackage = 14,
+    RemoveFromTransportPackage = 15
+}

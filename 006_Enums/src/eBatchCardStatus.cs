@@ -1,0 +1,14 @@
+/// <summary>
+/// Cancelled = -1 sits below every active status; 0 is not a member.
+/// </summary>
+public enum eBatchCardStatus
+{
+    Cancelled = -1,
+    Entered = 1,
+    Completed = 2,
+    InProgress = 3,
+    Forecast = 4,
+    Updated = 5,
+    Proposed = 6,
+    ForecastProposed = 7,
+}

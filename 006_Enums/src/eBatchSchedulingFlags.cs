@@ -1,0 +1,12 @@
+using System;
+
+/// <summary>
+/// Members are combined bitwise and each takes one bit; value 2 is free. Backed by long.
+/// </summary>
+[Flags]
+public enum eBatchSchedulingFlags : long
+{
+    ConsecutiveSchedules = 1,
+    MoveSourceBack = 4,
+    HonourPreferredShifts = 8,
+}

@@ -1,0 +1,10 @@
+/// <summary>
+/// Undefined = 0 is the default scheduling type.
+/// </summary>
+public enum eBatchSchedulingType
+{
+    Undefined = 0,
+    PlanOverManyDaysLeaveCurrent = 1,
+    ForceIntoSingleShift = 2,
+    MoveAnyExistingForward = 3,
+}

@@ -1,0 +1,11 @@
+/// <summary>
+/// Starts at 1; 0 is not a cheque status.
+/// </summary>
+public enum eChequeStatus
+{
+    Available = 1,
+    Reserved = 2,
+    Used = 3,
+    Void = 4,
+    Cancelled = 5,
+}

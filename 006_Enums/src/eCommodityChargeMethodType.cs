@@ -1,0 +1,11 @@
+/// <summary>
+/// Starts at 1; 0 is not a charge method.
+/// </summary>
+public enum eCommodityChargeMethodType
+{
+    Unit = 1,
+    Cubic = 2,
+    Weight = 3,
+    Length = 4,
+    Spaces = 5,
+}

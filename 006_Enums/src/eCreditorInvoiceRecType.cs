@@ -1,0 +1,11 @@
+/// <summary>
+/// Invoice = 0 is the default record type.
+/// </summary>
+public enum eCreditorInvoiceRecType
+{
+    Invoice = 0,
+    AdjustmentNote = 1,
+    ServiceInvoice = 2,
+    ServiceAdjustment = 3,
+    Template = 4,
+}

@@ -1,0 +1,17 @@
+/// <summary>
+/// Cancelled = 8 sits among the active statuses, so range comparisons do not exclude it.
+/// </summary>
+public enum eCustOrdPhysicalStatus
+{
+    Entered = 1,
+    Confirmed = 2,
+    PickJobGenerated = 3,
+    PartPicked = 4,
+    Picked = 5,
+    Despatched = 6,
+    Delivered = 7,
+    Cancelled = 8,
+    InTransit = 9,
+    Exception = 10,
+    Merged = 11,
+}

@@ -1,0 +1,13 @@
+/// <summary>
+/// Starts at 1; ordering differs from the creditor movement types.
+/// </summary>
+public enum eDebtorUpdateMovementTypes
+{
+    Invoices = 1,
+    Credits = 2,
+    SettlementDiscounts = 3,
+    Receipts = 4,
+    Journals = 5,
+    WithholdingTax = 6,
+    Adjustments = 7,
+}

@@ -1,0 +1,8 @@
+/// <summary>
+/// Starts at 1; 0 is not an action.
+/// </summary>
+public enum eFormulaHistoryAction
+{
+    Create = 1,
+    Update = 2,
+}

@@ -1,0 +1,13 @@
+/// <summary>
+/// All = 0 is the default and doubles as "every type" for filtering.
+/// </summary>
+public enum eInvoiceRecordType
+{
+    All = 0,
+    Invoice = 1,
+    CreditNotes = 2,
+    Quote = 3,
+    ServiceInvoice = 4,
+    ServiceCreditNote = 5,
+    InvoiceTemplate = 6,
+}

@@ -1,0 +1,19 @@
+/// <summary>
+/// Runs from 1 to 12 with no gaps. Manual run kinds are spread through the list rather than grouped
+/// together.
+/// </summary>
+public enum eInvoiceRunType
+{
+    Consignment = 1,
+    Manual_Invoice = 2,
+    Manual_CreditNotes = 3,
+    All_Invoices = 4,
+    WMS_Invoice = 5,
+    IMS_Invoice = 6,
+    SalesOrder = 7,
+    Manual_Quote = 8,
+    Manual_ServiceInvoice = 9,
+    PurchaseCredit = 10,
+    Manual_ServiceCreditNote = 11,
+    Manual_Template = 12,
+}

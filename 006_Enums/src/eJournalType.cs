@@ -1,0 +1,27 @@
+/// <summary>
+/// Runs from 1 to 20 with no gaps. Reversal kinds such as GeneralJournalReverse and
+/// PayrollJournal_Reverse have their own numbers, so each journal kind maps to exactly one value.
+/// </summary>
+public enum eJournalType
+{
+    DebtorsInvoices = 1,
+    CreditorPayments = 2,
+    StandingJournal = 3,
+    ReverseJournal = 4,
+    CashReceipt = 5,
+    DebtorsJournal = 6,
+    GeneralJournal = 7,
+    CreditorInvoices = 8,
+    CreditorsJournal = 9,
+    YearEnd = 10,
+    GeneralJournalReverse = 11,
+    DebtorAdjustmentNote = 12,
+    CreditorAdjustmentNote = 13,
+    ReconciliationExtra = 14,
+    PayrollJournal = 15,
+    PayrollJournal_Reverse = 16,
+    PromptPayment = 17,
+    AssetDepreciation = 18,
+    TaxJournal = 19,
+    Inventory = 20
+}

@@ -1,0 +1,11 @@
+/// <summary>
+/// Starts at 1; 0 is not a delivery type.
+/// </summary>
+public enum eNotificationDeliveryType
+{
+    Folder = 1,
+    Email = 2,
+    SMS = 3,
+    API = 4,
+    FTP = 5,
+}

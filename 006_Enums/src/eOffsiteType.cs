@@ -1,0 +1,8 @@
+/// <summary>
+/// Starts at 1; 0 is not an offsite type.
+/// </summary>
+public enum eOffsiteType
+{
+    Depot = 1,
+    Yard = 2,
+}

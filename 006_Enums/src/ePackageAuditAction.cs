@@ -1,0 +1,10 @@
+/// <summary>
+/// Starts at 1; 0 is not an action.
+/// </summary>
+public enum ePackageAuditAction
+{
+    Entry = 1,
+    AddConsignment = 2,
+    RemoveConsignment = 3,
+    Deconstruct = 4,
+}

@@ -1,0 +1,11 @@
+/// <summary>
+/// Starts at 1; 0 is not a source.
+/// </summary>
+public enum ePackageAuditSource
+{
+    EXE = 1,
+    Server = 2,
+    Web = 3,
+    WebAPI = 4,
+    Mobility = 5,
+}

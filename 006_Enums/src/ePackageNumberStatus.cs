@@ -1,0 +1,12 @@
+/// <summary>
+/// Starts at 1; 0 is not a status.
+/// </summary>
+public enum ePackageNumberStatus
+{
+    Available = 1,
+    Used = 2,
+    Void = 3,
+    Reserved = 4,
+    Deconstructed = 5,
+    Cancelled = 6,
+}

@@ -1,0 +1,13 @@
+/// <summary>
+/// Note3 bit Y   1=PickSlip Printed, 2 = Issued, 3 = Cancelled...4=InProgress
+/// </summary>
+public enum ePutawayStatus
+{
+	/// <summary>
+	/// These are stored as numbers, so keep the existing values.
+	/// </summary>
+	PickSlipPrinted	    = 1,
+	Issued			    = 2,
+	Cancelled		    = 3,
+    InProgress          = 4
+}

@@ -1,0 +1,14 @@
+public enum eRMS_TransferStatus
+{
+    /// <summary>
+    /// Cancelled is negative so it sorts below every live state; 5 and 6 are unused.
+    /// </summary>
+    Cancelled       = -1,
+    Transfer        = 1,
+    InTransit       = 2,
+    PickTransfer    = 3,
+    PickMovement    = 4,
+    InProgress      = 7,
+    Receipted       = 8,
+    Completed       = 9
+}

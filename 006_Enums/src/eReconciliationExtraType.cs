@@ -1,0 +1,8 @@
+public enum eReconciliationExtraType
+{
+    /// <summary>
+    /// The values are stored, so keep them.
+    /// </summary>
+    Income  = 1,
+    Expense = 2
+}

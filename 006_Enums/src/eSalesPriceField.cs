@@ -1,0 +1,8 @@
+public enum eSalesPriceField
+{
+	/// <summary>
+	/// The values are stored, so keep them.
+	/// </summary>
+	OrderDate	    = 1,
+	DateWanted	    = 2
+}

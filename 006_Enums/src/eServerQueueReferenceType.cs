@@ -1,0 +1,17 @@
+public enum eServerQueueReferenceType
+{
+	/// <summary>
+	/// CustomerOrder 1 and SalesOrder 10 are distinct codes; queue entries keep whichever number
+	/// was written.
+	/// </summary>
+	CustomerOrder			    = 1,
+	StockOrder				    = 2,
+	CustomerOrderBulkPick	    = 3,
+	LabelVerification		    = 4,
+	ReallocateReservations	    = 5,
+	Consignment				    = 6,
+	PurchaseOrder			    = 7,
+	StockMovementJob		    = 8,
+	SalesOrderBulkPickSlip	    = 9,
+    SalesOrder                  = 10
+}

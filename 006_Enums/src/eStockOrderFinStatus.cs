@@ -1,0 +1,14 @@
+public enum eStockOrderFinStatus
+{
+    /// <summary>
+    /// The values are stored, so keep them.
+    /// </summary>
+    Entered         = 1,
+    Priced          = 2,
+    ReadyToInvoice  = 3,
+    PreInvoice      = 4,
+    Invoiced        = 5,
+    Cancelled       = 6,
+    Processed       = 7,
+    NonInvoiceable  = 8
+}

@@ -1,0 +1,10 @@
+public enum eSubcontractorPaymentStatus
+{
+    /// <summary>
+    /// Entered is 0, so it is the default.
+    /// </summary>
+    Entered         = 0,
+    Invoiced        = 1,
+    Cancelled       = 2,
+    NoRCTIRequired  = 3
+}

@@ -1,0 +1,8 @@
+public enum eThaiTaxCategory
+{
+	/// <summary>
+	/// The values are stored, so keep them.
+	/// </summary>
+	VAT		= 1,
+	WT		= 2
+}

@@ -1,0 +1,12 @@
+public enum eTripPlanBreakType
+{
+    /// <summary>
+    /// The values are stored, so keep them.
+    /// </summary>
+    JourneyStart        = 1,
+    Rest                = 2,
+    NightRest           = 3,
+    Destination         = 4,
+    StationaryRest      = 5,
+    RestDay             = 6
+}

@@ -1,0 +1,12 @@
+public enum eTripPlanStatus
+{
+    /// <summary>
+    /// Cancelled is -1, below every live state.
+    /// </summary>
+    Cancelled       = -1,
+    Proposed        = 1,
+    InTransit       = 2,
+    Completed       = 3,
+    Finalised       = 4,
+    OutOfBalance    = 5
+}

@@ -1,0 +1,24 @@
+public enum eUOMType
+{
+	/// <summary>
+	/// Unknown 0 covers unset values; the numbers do not group units by kind, for example Tonne is
+	/// 15.
+	/// </summary>
+	Unknown			= 0,
+	Pallet			= 1,
+	Kilogram        = 2,
+	Litres          = 3,
+	Cubic			= 4,
+	Gram			= 5,
+	Milligram		= 6,
+	KiloJoule		= 7,
+	Metres	        = 8,
+	SquareMetres	= 9,
+	PalletSpaces	= 10,
+	HalfPallet		= 11,
+	Line			= 12,
+	Count			= 13,
+	Kilolitres		= 14,
+    Tonne           = 15,
+    IBC             = 16
+}

@@ -1,0 +1,9 @@
+public enum eWTReferenceType
+{
+	/// <summary>
+	/// The values are stored, so keep them.
+	/// </summary>
+	Debtor_CashReceipt	= 1,
+	Creditor_Payment	= 2,
+	Prompt_Payment		= 3
+}

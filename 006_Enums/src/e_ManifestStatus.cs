@@ -1,0 +1,12 @@
+public enum e_ManifestStatus
+{
+    /// <summary>
+    /// Cancelled is -1 and Proposed is 0, so the default is Proposed.
+    /// </summary>
+    Cancelled       = -1,
+    Proposed        = 0,
+    InTransit       = 1,
+    Arrived         = 2,
+    Completed       = 3,
+    Runsheet        = 4
+}

@@ -1,0 +1,8 @@
+public enum enumWMSExtraChargePopulatedByContext
+{
+    /// <summary>
+    /// Unknown 0 covers unset values.
+    /// </summary>
+    Unknown     = 0,
+    ChargeType  = 1
+}
