@@ -1,0 +1,10 @@
+#!/bin/bash
+# Builds the whole solution, then runs every test project under tests/ with the xunit console runner on Mono.
+set -e
+cd "$(dirname "$0")"
+export MONO_IOMAP=all
+dotnet build LANTAVIA.sln -c Release -nologo -v q
+RUNNER="$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe"
+TESTS=$(ls tests/*/bin/Release/net48/*.Tests.dll 2>/dev/null || true)
+if [ -z "$TESTS" ]; then echo "no test project built yet"; exit 0; fi
+xvfb-run -a mono "$RUNNER" $TESTS -parallel none -noshadow
