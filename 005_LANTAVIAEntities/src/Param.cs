@@ -134,14 +134,14 @@ namespace LANTAVIA.Entities
         public long ID = -1;                
         public string ParamName = "";       
         public string Description = "";     
-        public YesNoType Editable = YesNoType.YES; 
+        public YesNoType Editable = YesNoType.Yes; 
         /// <summary>
         /// _OrigGroupID and _OrigParamName keep earlier values next to GroupID and ParamName, so
         /// the current and previous values can be compared.
         /// </summary>
         public long _OrigGroupID;
         public long GroupID = 0;            
-        public YesNoType Active = YesNoType.YES;   
+        public YesNoType Active = YesNoType.Yes;   
         public string OrderBy = "";         
         public string Notes = "";           
         public DateTime EnteredDate;     

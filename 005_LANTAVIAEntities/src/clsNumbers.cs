@@ -1,6 +1,6 @@
 using System;
 
-namespace LANTAVIA.Entities
+namespace LANTAVIA
 {
     /// <summary>
     /// Formatting uses the "C" specifier, so the currency symbol and separators follow the current

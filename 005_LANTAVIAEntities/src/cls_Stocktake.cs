@@ -8,7 +8,7 @@ namespace LANTAVIA.Entities
 	/// Stocktake header synchronised to devices; each field's attribute decides whether it syncs
 	/// and how its ID is mapped.
 	/// </summary>
-	[cls_Sync.TableAttribute("Stocktake", IsSync = true, SyncType = "LANTAVIA.Entities.cls_Sync")] 
+	[cls_Sync.Table("Stocktake", IsSync = true, SyncType = "LANTAVIA.Entities.cls_Sync")] 
 	public class cls_Stocktake: cls_Sync
 	{
 		/// <summary>

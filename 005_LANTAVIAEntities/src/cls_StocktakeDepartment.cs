@@ -6,7 +6,7 @@ namespace LANTAVIA.Entities
 	/// <summary>
 	/// Synced link between a stocktake and a department, with both IDs mapped through their tables.
 	/// </summary>
-	[cls_Sync.TableAttribute("StocktakeDepartment", IsSync = true, SyncType = "LANTAVIA.Entities.cls_Sync")]
+	[cls_Sync.Table("StocktakeDepartment", IsSync = true, SyncType = "LANTAVIA.Entities.cls_Sync")]
 	public class cls_StocktakeDepartment : cls_Sync
 	{
 		/// <summary>

@@ -7,7 +7,7 @@ namespace LANTAVIA.Entities
 	/// <summary>
 	/// Synced stocktake line with one row per batch, bin and grade combination.
 	/// </summary>
-	[cls_Sync.TableAttribute("StocktakeLine", IsSync = true, SyncType = "LANTAVIA.Entities.cls_Sync")]
+	[cls_Sync.Table("StocktakeLine", IsSync = true, SyncType = "LANTAVIA.Entities.cls_Sync")]
 	public class cls_StocktakeLine: cls_Sync
 	{
 		[Field(Sync = false)]

@@ -12,4 +12,8 @@ public enum eAnswerType
     Checkbox = 7,
     Datetime = 8,
     Signature = 10,
+    // Names the callers use for the members above.
+    Yes_No = YesNo,
+    // Names the callers use for the members above.
+    Integer = Numeric, Decimal = Numeric
 }

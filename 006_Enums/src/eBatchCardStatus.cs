@@ -11,4 +11,9 @@ public enum eBatchCardStatus
     Updated = 5,
     Proposed = 6,
     ForecastProposed = 7,
+    // Names the callers use for the members above.
+    eCompleteBatchCardStatus = Completed, eInProductionBatchCardStatus = InProgress,
+    Created = Entered, Produced = Completed,
+    // No status yet; 0 has no other name.
+    NotSet = 0
 }

@@ -7,4 +7,6 @@ public enum eBatchSchedulingType
     PlanOverManyDaysLeaveCurrent = 1,
     ForceIntoSingleShift = 2,
     MoveAnyExistingForward = 3,
+    // Names the callers use for the members above.
+    Not_Set = Undefined
 }

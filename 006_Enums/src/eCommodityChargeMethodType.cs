@@ -8,4 +8,6 @@ public enum eCommodityChargeMethodType
     Weight = 3,
     Length = 4,
     Spaces = 5,
+    // Names the callers use for the members above.
+    Units = Unit
 }

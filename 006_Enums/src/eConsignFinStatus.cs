@@ -11,4 +11,6 @@ public enum eConsignFinStatus
     PreInvoice = 4,
     Invoiced = 5,
     Completed = 6,
+    // Names the callers use for the members above.
+    Unpriced = Entered, Estimated = Quoted, ReadyForInvoice = Ready, PreForwarded = PreInvoice
 }

@@ -27,4 +27,9 @@ public enum eConsignOperStatus
     WebDraft = 30,
     WithOnforwarder = 31,
     InProgress = 32,
+    // Names the callers use for the members above.
+    Booked = Entered, Deleted = Cancelled, OnForward = WithOnforwarder, OnBoard = Manifested,
+    InComplete = Pending,
+    // Names the callers use for the members above.
+    WEB_DRAFT = WebDraft
 }

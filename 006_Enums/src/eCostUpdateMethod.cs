@@ -6,4 +6,6 @@ public enum eCostUpdateMethod
     Average = 1,
     Standard = 2,
     LastCost = 3,
+    // Names the callers use for the members above.
+    Weighted_Average = Average, eAverageCost = Average, eLastCostHistoric = LastCost
 }

@@ -8,4 +8,6 @@ public enum eCreditorInvoiceRecType
     ServiceInvoice = 2,
     ServiceAdjustment = 3,
     Template = 4,
+    // Names the callers use for the members above.
+    Creditnote = AdjustmentNote, Adjustment = AdjustmentNote
 }

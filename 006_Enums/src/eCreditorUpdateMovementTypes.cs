@@ -9,4 +9,10 @@ public enum eCreditorUpdateMovementTypes
     Journals = 4,
     WithholdingTax = 5,
     Adjustments = 6,
+    // Names the callers use for the members above.
+    ucmtWithholdingTax = WithholdingTax,
+    // Names the callers use for the members above.
+    ucmtCredit = Credits, ucmtInvoice = Invoices, ucmtJournal = Journals, ucmtReceipt = Payments,
+    ucmtAdjustment = Adjustments, CreditMemo = Credits, Invoice = Invoices, Journal = Journals,
+    Payment = Payments
 }

@@ -11,4 +11,6 @@ public enum eCustOrdFinancialStatus
     Cancelled = 6,
     Processed = 7,
     NonInvoiceable = 8,
+    // Names the callers use for the members above.
+    eSelected_For_Invoicing = ReadyToInvoice
 }

@@ -14,4 +14,9 @@ public enum eCustOrdPhysicalStatus
     InTransit = 9,
     Exception = 10,
     Merged = 11,
+    // Names the callers use for the members above.
+    eDespatched = Despatched,
+    // Names the callers use for the members above.
+    Order_Despatched = Despatched, Order_Picked = Picked, PartialPicked = PartPicked,
+    Void = Cancelled
 }

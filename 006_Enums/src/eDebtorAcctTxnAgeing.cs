@@ -9,4 +9,9 @@ public enum eDebtorAcctTxnAgeing
     SixtyDays = 2,
     NinetyDays = 3,
     OneTwentyPlusDays = 4,
+    // Names the callers use for the members above.
+    eThirtyDays = ThirtyDays, eSixtyDays = SixtyDays, eNinetyDays = NinetyDays,
+    eCurrent = Current,
+    // Names the callers use for the members above.
+    eHundredTwentyDays = OneTwentyPlusDays
 }

@@ -10,4 +10,6 @@ public enum eDebtorUpdateMovementTypes
     Journals = 5,
     WithholdingTax = 6,
     Adjustments = 7,
+    // Names the callers use for the members above.
+    CashReceipts = Receipts
 }

@@ -36,4 +36,9 @@ public enum eDocumentReferenceType
     StockRevaluation = 29,
     PurchaseOrderInvoiced = 30,
     BankDeposit = 31,
+    // Names the callers use for the members above.
+    CreditorInvoice = Creditor_Invoice, CreditorAdjustmentNote = Creditor_AdjustmentNote,
+    // Names the callers use for the members above.
+    CashReceipt = Debtor_Receipt, PromptPay = PromptPayment,
+    CreditorAutoEFT = Creditor_Payment_AutoEFT
 }

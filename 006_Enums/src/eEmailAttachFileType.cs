@@ -16,4 +16,6 @@ public enum eEmailAttachFileType
     XLS = 10,
     XLSX = 11,
     HTML = 12,
+    // Names the callers use for the members above.
+    textCSV = CSV, textPlain = TXT, PDFOctect = PDF
 }

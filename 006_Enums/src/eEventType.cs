@@ -32,4 +32,6 @@ public enum eEventType
     StockOrderPickedUp = 201,
     StockOrderReceipted = 202,
     PutawayIssued = 203,
+    // Names the callers use for the members above.
+    CONSIGNMENT_CREATED = ConsignmentCreated, StockOrder_Receipted = StockOrderReceipted
 }

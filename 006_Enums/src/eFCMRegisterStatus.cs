@@ -5,4 +5,6 @@ public enum eFCMRegisterStatus
 {
     Created = 0,
     Cancelled = 1,
+    // Names the callers use for the members above.
+    RegisterExtractCreated = Created
 }

@@ -10,4 +10,6 @@ public enum eFreightdimensionType
     Height = 5,
     Length = 6,
     Width = 7,
+    // Names the callers use for the members above.
+    item = Items
 }

@@ -10,4 +10,8 @@ public enum eInvoiceRecordType
     ServiceInvoice = 4,
     ServiceCreditNote = 5,
     InvoiceTemplate = 6,
+    // Names the callers use for the members above.
+    CreditNote = CreditNotes, DebtorInvoice = Invoice, LANTAVIA_Invoice = Invoice,
+    DebtorServiceInvoice = ServiceInvoice, DebtorCreditNote = CreditNotes,
+    DebtorServiceCreditNote = ServiceCreditNote
 }

@@ -16,4 +16,7 @@ public enum eInvoiceRunType
     PurchaseCredit = 10,
     Manual_ServiceCreditNote = 11,
     Manual_Template = 12,
+    // Names the callers use for the members above.
+    WMS = WMS_Invoice, WarehouseInvoice = WMS_Invoice, TMS = Consignment,
+    ConsignmentInvoice = Consignment
 }

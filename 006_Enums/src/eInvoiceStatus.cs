@@ -8,4 +8,8 @@ public enum eInvoiceStatus
     Distributed = 2,
     Cancelled = 3,
     Reserved = 4,
+    // Names the callers use for the members above.
+    Invoice_Status_Cancel = Cancelled, Invoice_Status_Distributed = Distributed,
+    Invoice_Status_Entered = Entered, Invoice_Status_Update = Updated,
+    Invoice_Status_Reserved = Reserved, eDeleted = Cancelled
 }

@@ -7,4 +7,7 @@ public enum eJournalStatus
     Cancelled = 1,
     Updated = 2,
     Distributed = 3,
+    // Names the callers use for the members above.
+    JS_CANCELLED = Cancelled, JS_DISTRIBUTED = Distributed, JS_ENTERED = Entered,
+    JS_UPDATED = Updated
 }

@@ -23,5 +23,9 @@ public enum eJournalType
     PromptPayment = 17,
     AssetDepreciation = 18,
     TaxJournal = 19,
-    Inventory = 20
+    Inventory = 20,
+    // Names the callers use for the members above.
+    YearEndJournal = YearEnd, EOY_JOURNAL = YearEnd, CreditorsInvoices = CreditorInvoices,
+    Depreciation = AssetDepreciation, CreditorsDebitNote = CreditorAdjustmentNote,
+    ManualInventory = Inventory
 }

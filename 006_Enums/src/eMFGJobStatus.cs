@@ -10,4 +10,7 @@ public enum eMFGJobStatus
     OnHold = 4,
     Completed = 5,
     Forecast = 6,
+    // Component stages of a job.
+    ComponentAllocating = 7, WaitingForComponents = 8, PartPicked = 9, ComponentInProgress = 10,
+    PartComplete = 11
 }

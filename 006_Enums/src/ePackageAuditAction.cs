@@ -7,4 +7,6 @@ public enum ePackageAuditAction
     AddConsignment = 2,
     RemoveConsignment = 3,
     Deconstruct = 4,
+    // Names the callers use for the members above.
+    Created = Entry, Add = AddConsignment, Deconstructed = Deconstruct
 }

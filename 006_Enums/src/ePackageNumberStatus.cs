@@ -9,4 +9,6 @@ public enum ePackageNumberStatus
     Reserved = 4,
     Deconstructed = 5,
     Cancelled = 6,
+    // Names the callers use for the members above.
+    FREE = Available, Open = Available
 }

@@ -12,4 +12,9 @@ public enum ePaymentType
     Voucher = 6,
     Unspecified = 7,
     Afterpay = 8,
+    // Names the callers use for the members above.
+    ChequeManual = Cheque_Manual, ChequeAuto = Cheque_Auto, EFTManual = EFT_Manual,
+    EFTAuto = EFT_Auto,
+    // Names the callers use for the members above.
+    Cheque = Cheque_Manual
 }

@@ -66,7 +66,9 @@ public enum ePurchaseOrderType
     IndirectMaterials   = 7,
     IndirectSpecial     = 8,
     Indent              = 9,
-    StockTransfer       = 10
+    StockTransfer       = 10,
+	// Names the callers use for the members above.
+	eTransfer = StockTransfer
 }
 
 /// <summary>
@@ -138,7 +140,9 @@ public enum ePurchaseOrderFinStatus
 	ReadyToInvoice	            = 3,
 	PreInvoice		            = 4,
 	Invoiced		            = 5,
-	Cancelled		            = 6
+	Cancelled		            = 6,
+	// Names the callers use for the members above.
+	AwaitingInvoice = ReadyToInvoice
 }
 public enum ePurchaseCreditFinStatus
 {
@@ -147,7 +151,9 @@ public enum ePurchaseCreditFinStatus
     ReadyToInvoice              = 3,
     PreInvoice                  = 4,
     Invoiced                    = 5,
-    Cancelled                   = 6
+    Cancelled                   = 6,
+    // Names the callers use for the members above.
+    AwaitingInvoice = ReadyToInvoice
 }
 
 public enum ePurchaseCreditCharged

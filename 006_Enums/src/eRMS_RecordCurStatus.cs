@@ -12,5 +12,7 @@ public enum eRMS_RecordCurStatus
     Picking         = 7,
     PutAway         = 8,
     TransferPick    = 9,
-    Disposed        = 10
+    Disposed        = 10,
+    // Names the callers use for the members above.
+    In_Warehouse = InStorage
 }

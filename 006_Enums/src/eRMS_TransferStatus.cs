@@ -10,5 +10,7 @@ public enum eRMS_TransferStatus
     PickMovement    = 4,
     InProgress      = 7,
     Receipted       = 8,
-    Completed       = 9
+    Completed       = 9,
+    // Names the callers use for the members above.
+    Canceled = Cancelled
 }

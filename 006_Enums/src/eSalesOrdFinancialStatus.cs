@@ -20,5 +20,9 @@ public enum eSalesOrdFinancialStatus
     /// <summary>
     /// OnConsignment is 9; the numbers do not follow the order of the process.
     /// </summary>
-    OnConsignment       = 9
+    OnConsignment       = 9,
+    // Names the callers use for the members above.
+    IsInvoiced = Invoiced,
+    // Names the callers use for the members above.
+    SalesOrderInvoicedComplete = Invoiced
 }

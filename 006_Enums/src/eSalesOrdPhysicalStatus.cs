@@ -17,4 +17,6 @@ public enum eSalesOrdPhysicalStatus
     Cancelled		    = 8,
     Forecast		    = 9,
     InTransit           = 10,
+    // Names the callers use for the members above.
+    eORDER_DESPATCHED = Despatched
 }

@@ -4,5 +4,7 @@ public enum eSalesPriceField
 	/// The values are stored, so keep them.
 	/// </summary>
 	OrderDate	    = 1,
-	DateWanted	    = 2
+	DateWanted	    = 2,
+	// Names the callers use for the members above.
+	Delivery_Date = DateWanted
 }

@@ -13,5 +13,11 @@ public enum eServerQueueReferenceType
 	PurchaseOrder			    = 7,
 	StockMovementJob		    = 8,
 	SalesOrderBulkPickSlip	    = 9,
-    SalesOrder                  = 10
+    SalesOrder                  = 10,
+	// Names the callers use for the members above.
+	eStockOrder = StockOrder, eCustomerOrder = CustomerOrder, eConsignment = Consignment,
+	eSalesOrder = SalesOrder,
+	// Names the callers use for the members above.
+	SalesOrderBulkSlip = SalesOrderBulkPickSlip, StockMovement = StockMovementJob,
+	ConsignmentID = Consignment
 }

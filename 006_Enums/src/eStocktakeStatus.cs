@@ -8,5 +8,8 @@ public enum eStocktakeStatus
 	CountCompleted		= 2,
 	EntryCompleted		= 3,
 	Updated				= 4,
-	Cancelled			= 99
+	Cancelled			= 99,
+	// Names the callers use for the members above.
+	New = Generated, InputCounts = CountSheetPrinted, SummaryReport = EntryCompleted,
+	Working = Generated, ReadyToEnterCount = CountSheetPrinted, ReadyToUpdate = EntryCompleted
 }

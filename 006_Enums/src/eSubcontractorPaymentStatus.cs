@@ -6,5 +6,7 @@ public enum eSubcontractorPaymentStatus
     Entered         = 0,
     Invoiced        = 1,
     Cancelled       = 2,
-    NoRCTIRequired  = 3
+    NoRCTIRequired  = 3,
+    // Names the callers use for the members above.
+    Not_Invoiced = Entered
 }

@@ -4,5 +4,7 @@ public enum eSubcontractorWorkingType
 	/// Pickup is 0, so it is the default.
 	/// </summary>
 	Pickup		= 0,
-	Delivery	= 1
+	Delivery	= 1,
+	// Names the callers use for the members above.
+	Pickups = Pickup
 }

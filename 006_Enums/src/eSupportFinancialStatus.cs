@@ -8,5 +8,9 @@ public enum eSupportFinancialStatus
 	Support			    = 2,
 	Priced			    = 3,
 	Ready_to_Invoice	= 4,
-	Invoiced_Completed	= 5
+	Invoiced_Completed	= 5,
+	// Names the callers use for the members above.
+	ReadyToInvoice = Ready_to_Invoice,
+	// Names the callers use for the members above.
+	Completed = Invoiced_Completed, OnSupport = Support
 }

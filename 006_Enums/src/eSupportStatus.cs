@@ -22,4 +22,6 @@ public enum eSupportStatus
     FollowUp            = 15,
     Closed              = 16,
     InProgress          = 17,
+    // Names the callers use for the members above.
+    QA = QualityControl
 }

@@ -5,5 +5,7 @@ public enum eTimeCardAutoMethod
     /// </summary>
     Undefined               = 0,
     StandardRate            = 1,
-    BatchCompletionTimes    = 2
+    BatchCompletionTimes    = 2,
+    // Names the callers use for the members above.
+    NotSet = Undefined, Standardised = StandardRate
 }

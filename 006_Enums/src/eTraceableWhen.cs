@@ -5,5 +5,7 @@ public enum eTraceableWhen
     /// </summary>
     InOnly          = 1,
     OutOnly         = 2,
-    InAndOut        = 3
+    InAndOut        = 3,
+    // Names the callers use for the members above.
+    Both = InAndOut
 }

@@ -8,5 +8,7 @@ public enum eTripPlanStatus
     InTransit       = 2,
     Completed       = 3,
     Finalised       = 4,
-    OutOfBalance    = 5
+    OutOfBalance    = 5,
+    // Names the callers use for the members above.
+    New = Proposed
 }

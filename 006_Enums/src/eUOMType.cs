@@ -20,5 +20,10 @@ public enum eUOMType
 	Count			= 13,
 	Kilolitres		= 14,
     Tonne           = 15,
-    IBC             = 16
+    IBC             = 16,
+	// A unit whose quantity varies by line.
+	VaryingBy = 17,
+	// Names the callers use for the members above.
+	Weight_KG = Kilogram, TONNES = Tonne, M3 = Cubic, Weight = Kilogram, Volume = Cubic,
+	PALLET_SINGLE = Pallet, Each = Count
 }

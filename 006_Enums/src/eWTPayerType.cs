@@ -8,5 +8,9 @@ public enum eWTPayerType
     /// PayOneTime and Other have no group comment.
     /// </summary>
     PayOneTime          = 3,
-    Other               = 4
+    Other               = 4,
+    // Names the callers use for the members above.
+    Pay_Every_Time = PayEveryTime, Pay_One_Time = PayOneTime,
+    // Names the callers use for the members above.
+    At_Source = WithheldAtSource, Others = Other
 }

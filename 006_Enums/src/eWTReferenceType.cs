@@ -5,5 +5,7 @@ public enum eWTReferenceType
 	/// </summary>
 	Debtor_CashReceipt	= 1,
 	Creditor_Payment	= 2,
-	Prompt_Payment		= 3
+	Prompt_Payment		= 3,
+	// Names the callers use for the members above.
+	CashReceipts = Debtor_CashReceipt
 }

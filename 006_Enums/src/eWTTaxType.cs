@@ -18,5 +18,7 @@ public enum eWTTaxType
 	Line4b24	= 12,
 	Line4b25	= 13,
 	Line5		= 14,
-	Line6		= 15
+	Line6		= 15,
+	// Names the callers use for the members above.
+	Others = Line6
 }

@@ -10,5 +10,7 @@ public enum e_LocationReferenceType
     OnForwarding                = 5,
     Entered                     = 6,
     ContainerPickupPoint        = 7,
-    ContainerReturnPoint        = 8
+    ContainerReturnPoint        = 8,
+    // Names the callers use for the members above.
+    Depot = Warehouse_Depot
 }

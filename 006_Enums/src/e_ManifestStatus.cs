@@ -8,5 +8,9 @@ public enum e_ManifestStatus
     InTransit       = 1,
     Arrived         = 2,
     Completed       = 3,
-    Runsheet        = 4
+    Runsheet        = 4,
+    // Names the callers use for the members above.
+    ManifestInTransit = InTransit, ManifestCompleted = Completed, ManifestCancelled = Cancelled,
+    ManifestPlanned = Proposed, AtDestination = Arrived, NEW_MANIFEST = Proposed,
+    Created = Proposed, Closed = Completed
 }

@@ -16,5 +16,7 @@ public enum e_ManifestType
     CollectFromDepot            = 10,
     PickupToAlternativeDepot    = 11,
     LocalManifestDepotToDepot   = 12,
-    DeliverDirect               = 13
+    DeliverDirect               = 13,
+    // Names the callers use for the members above.
+    Linehaul = Line_Haul
 }

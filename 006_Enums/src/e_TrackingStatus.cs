@@ -27,5 +27,8 @@ public enum e_TrackingStatus
     CollectEmpty            = 21,
     CollectEmptyInProgress  = 22,
     CollectedEmpty          = 23,
-    EmptyInTransit          = 24        
+    EmptyInTransit          = 24,
+    // Names the callers use for the members above.
+    eUnableToPickup = UnableToPickup, eDelivered = Delivered, ePickedUp = PickedUp,
+    eNotDelivered = NotDelivered        
 }

@@ -12,5 +12,7 @@ public enum enumAPIType
     AusXpress                       = 7,
     Radaro                          = 8,
     Northline                       = 9,
-    TNT                             = 10
+    TNT                             = 10,
+    // Names the callers use for the members above.
+    ConnectSourceAssetData = ConnectSource_AssetData
 }

@@ -5,5 +5,10 @@ public enum enumDataType
     /// </summary>
     String      = 1,
     Date        = 2,
-    Number      = 3
+    Number      = 3,
+    // Names the callers use for the members above.
+    eDate = Date,
+    // Names the callers use for the members above.
+    Numeric = Number, eNumeric = Number, Currency = Number, StringEn = String, Text = String,
+    eText = String, DateEn = Date, MultiRowDateField = Date
 }

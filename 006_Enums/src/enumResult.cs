@@ -13,5 +13,7 @@ public enum enumResult
     DoNotDeliver            = 9,
     DetailsSentByEmail      = 10,
     DetailsSentBySMS        = 11,
-    Unreachable             = 99
+    Unreachable             = 99,
+    // Names the callers use for the members above.
+    Email_Sent = DetailsSentByEmail
 }

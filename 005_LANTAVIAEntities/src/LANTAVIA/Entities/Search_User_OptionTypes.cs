@@ -1,7 +1,7 @@
 using LANTAVIA.Enums;
 using static System.Text.RegularExpressions.Regex;
 
-namespace LANTAVIA.Entities.LANTAVIA.Entities
+namespace LANTAVIA.Entities
 {
     /// <summary>
     /// SearchKey is private, so only SearchType can be set from outside.

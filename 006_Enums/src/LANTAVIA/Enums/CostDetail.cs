@@ -11,6 +11,8 @@ namespace LANTAVIA.Enums
         SubContractorCost = 3,
         LinehaulCost = 4,
         LocalCost = 5,
-        ExtraCost = 6
+        ExtraCost = 6,
+        // Names the callers use for the members above.
+        Subcontractor = SubContractorCost, OnForwarding = OnforwardCost
     }
 }

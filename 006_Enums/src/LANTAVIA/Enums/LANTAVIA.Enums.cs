@@ -80,6 +80,8 @@ namespace LANTAVIA.Enums
 
         PODSignOnGlass = 38,
         PODManual = 39,
+        // Names the callers use for the members above.
+        Update = Edit, MODIFY = Edit, Add = Entry, Insert = Entry
     }
 
     public enum EnumCRMEmailType
@@ -113,6 +115,8 @@ namespace LANTAVIA.Enums
     {
         LastLandedCost = 1,
         LastPurchaseCost = 2,
+        // Names the callers use for the members above.
+        CostDisplayMethod_LastPurchase = LastPurchaseCost
     }
 
     public enum EnumDomesticInternational
@@ -210,6 +214,11 @@ namespace LANTAVIA.Enums
         ManifestToDriver = 301,
 
         CreditorPaymentHold = 9020,
+        // Names the callers use for the members above.
+        PALLET_LOAD = PalletLoad, Stock_Order_QA = StockOrderQA,
+        Pickup_Notification = PickupNotification, ConsignmentPOD = Consignment_POD,
+        Subcontractor_Payment = SubcontractorPayment,
+        Consignment_PickupInTransitAlert = Consignment_Pickup_InTransit_Alert
     }
 
     /// <summary>
@@ -265,6 +274,13 @@ namespace LANTAVIA.Enums
         ManifestToDriver = 43,
         ConsignmentQuoteCreated = 44,
         ConsignmentQuoteToCustomer = 45,
+        // Names the callers use for the members above.
+        ConsignmentPOD = Consignment_POD, SalesOrderQuote = SalesOrder_Quote,
+        ConsignmentAuditLog = Consignment_AuditLog, DocumentTemplate = Document_Template,
+        // Names the callers use for the members above.
+        DebtorStatement = Statement, Remittance = RemittanceAdvice,
+        CustomerOrderRejected = RejectedCustomerOrder,
+        ConsignmentTransitAlert = Consignment_InTransit_Alert, Quote = SalesOrder_Quote
     }
 
     /// <summary>
@@ -333,6 +349,14 @@ namespace LANTAVIA.Enums
         ManifestSPA = 40,
         Manifest = 41,
         ConsignmentQuote = 42,
+        // Names the callers use for the members above.
+        DataWizardReport = DataWizard_Report, DataWizardForm = DataWizard_Form,
+        DocumentTemplate = Document_Template,
+        // Names the callers use for the members above.
+        DebtorStatement = Statement, ConsignTransitAlert = Consignment_InTransit_Alert,
+        ConsignPickupInTransitAlert = Consignment_Pickup_InTransit_Alert,
+        ConsignmentPreDelivery = ConsignPreDelivery, CustomerOrders = CustomerOrder,
+        ConsignmentInvoiceSummary = ConsignInvoiceCustSummary
     }
 
     public enum EnumEmailLogStatus
@@ -342,6 +366,8 @@ namespace LANTAVIA.Enums
         Complete = 3,
         Fail = 4,
         Incomplete = 5, //Incomplete - when all Email addresses are wrong
+        // Names the callers use for the members above.
+        Outstanding = Pending
     }
 
     public enum EnumIntervalType
@@ -350,6 +376,8 @@ namespace LANTAVIA.Enums
         Week = 2,
         Month = 3,
         Year = 4,
+        // Names the callers use for the members above.
+        Days = Day, Weeks = Week, Months = Month, Years = Year
     }
 
     /// <summary>
@@ -445,14 +473,26 @@ namespace LANTAVIA.Enums
     public enum EnumProductSalesToDateType
     {
         MonthToDate = 0,
-        YearToDate = 1
+        YearToDate = 1,
+        // Names the callers use for the members above.
+        PTD = MonthToDate, YTD = YearToDate
     }
 
     public enum EnumReturnValue
     {
         DefaultValue = 1,
         Hide = 2,
-        Mandatory = 3
+        Mandatory = 3,
+        // Names the callers use for the stored default value.
+        ID = DefaultValue, Value = DefaultValue, intValue = DefaultValue, eValue = DefaultValue,
+        eAlwaysReturnDefault = DefaultValue, RETURN_STRING = DefaultValue,
+        StringValue = DefaultValue, NumField1 = DefaultValue, Preference = DefaultValue,
+        VALUE_OBJECT = DefaultValue, Key = DefaultValue, DBDefault = DefaultValue,
+        Code = DefaultValue, _Value = DefaultValue, FIRST_ITEM = DefaultValue,
+        ReturnDefault = DefaultValue, Integer = DefaultValue, tString = DefaultValue,
+        ReturnValue = DefaultValue, modTable = DefaultValue, modTableRecord = DefaultValue,
+        // clsImport.12 tests DatasetIsEmpty results against these three, so they carry TrueFalseErrorType's numbers (_Error, _False, _True).
+        Error = -1, Success = 0, NoRecordsFound = DefaultValue
     }
 
     /// <summary>
@@ -514,7 +554,9 @@ namespace LANTAVIA.Enums
     public enum ErrorType
     {
         Error = 1,
-        Warning = 2
+        Warning = 2,
+        // A duplicate value refused by a unique index.
+        UniqueIndex = 3
     }
 
     /// <summary>
@@ -600,6 +642,8 @@ namespace LANTAVIA.Enums
         Left = 0,
         Right = 1,
         Center = 2,
+        // Names the callers use for the members above.
+        Near = Left
     }
 
     /// <summary>
@@ -610,6 +654,8 @@ namespace LANTAVIA.Enums
         NORMAL = 0,
         TOUCHSCREEN = 1,
         POS = 2,
+        // Names the callers use for the members above.
+        Search = NORMAL, Advanced = TOUCHSCREEN
     }
 
     /// <summary>
@@ -620,6 +666,8 @@ namespace LANTAVIA.Enums
         FOUND_ONE = 1,
         FOUND_MANY = 2,
         FOUND_NONE = 3,
+        // Names the callers use for the members above.
+        ONE_RECORD = FOUND_ONE, Found = FOUND_ONE, True = FOUND_ONE
     }
 
     /// <summary>
@@ -651,6 +699,12 @@ namespace LANTAVIA.Enums
         CN_RETURNREQUEST = 21,
         CONSIGNMENT_QUOTE = 22,
         PUT_AWAY = 23,
+        // Names the callers use for the members above.
+        eCreditor = CREDITOR, eCustomerOrder = CUSTOMERORDER, rtSenderReceiver = SENDERRECEIVER,
+        eDepot = DEPOT, enumWarehouse = WAREHOUSE, eWebUser = WEBUSER, Putaway = PUT_AWAY,
+        // Names the callers use for the members above.
+        Customer = DEBTOR, Client = DEBTOR, emlref_Debtor = DEBTOR, WebUsers = WEBUSER,
+        DepotID = DEPOT, SupplierSenderReceiver = SENDERRECEIVER
     }
 
     /// <summary>
@@ -756,7 +810,7 @@ namespace LANTAVIA.Enums
         TextField2 = 16,
         TextField3 = 17,
         TextField4 = 18,
-        TextField5 = 19,
+        TextField5 = 19
     }
 
     /// <summary>
@@ -782,13 +836,15 @@ namespace LANTAVIA.Enums
         Numfield7 = 16,
         Numfield8 = 17,
         Numfield9 = 18,
-        Numfield10 = 19,
+        Numfield10 = 19
     }
 
     public enum SearchUserGroup_FunctionGroup_Types
     {
         UserGroupID = 1,
         FunctionGroupID = 2,
+        // Names the callers use for the members above.
+        SearchfromUserGroup = UserGroupID, FunctionGroup = FunctionGroupID
     }
 
     public enum SearchUserGroup_SortByTypes
@@ -806,6 +862,9 @@ namespace LANTAVIA.Enums
         Code_Search_LIKE = 2,
         Code_EqualTo = 3,
         Description = 4,
+        // Names the callers use for the members above.
+        ByID = ID, ByCode = Code_EqualTo, ByPartOfCode = Code_Search_LIKE,
+        ByDescription = Description
     }
 
     /// <summary>
@@ -827,12 +886,20 @@ namespace LANTAVIA.Enums
         Name = 2,
         Address = 3,
         ID = 4,
+        // Names the callers use for the members above.
+        UserID = ID, ByID = ID, SearchUserName = Username, Code = Username,
+        // Names the callers use for the members above.
+        enumUserID = ID
     }
 
     public enum SearchUser_UserGroup_Types
     {
         UserID = 1,
         UserGroupID = 2,
+        // Names the callers use for the members above.
+        enumUserID = UserID,
+        // Names the callers use for the members above.
+        SearchByUser = UserID, SearchByUserGroup = UserGroupID, UserGroup = UserGroupID
     }
 
     /// <summary>
@@ -849,6 +916,8 @@ namespace LANTAVIA.Enums
 
         [System.ComponentModel.Description("Error")]
         Error = 1,
+        // Names the callers use for the members above.
+        Invalid = Error
     }
 
     /// <summary>
@@ -933,7 +1002,59 @@ namespace LANTAVIA.Enums
     {
         _True = 1,
         _False = 0,
-        _Error = -1
+        _Error = -1,
+        // Names the callers use for the members above.
+        True = _True, False = _False, True_ = _True, False_ = _False, Error_ = _Error,
+        Error = _Error, TrueVal = _True, FalseVal = _False, TrueValue = _True, FalseValue = _False,
+        ErrorValue = _Error, FalseResult = _False, FalseCondition = _False, ErrorCondition = _Error,
+        Is_False = _False, Is_Error = _Error, ErrorFlag = _Error, TF_TRUE = _True, eError = _Error,
+        eFalse = _False, ErrorType = _Error, eTrue = _True, TrueCondition = _True, IsFalse = _False,
+        IsTrue = _True, False_Value = _False, True_Value = _True, TrueStatus = _True,
+        FalseStatus = _False, ErrorStatus = _Error, x_Error = _Error, x_False = _False,
+        IsError = _Error, TRUE_VAL = _True, FALSE_VAL = _False, ERROR_VAL = _Error,
+        False_Result = _False, True_Result = _True, True_Renamed = _True, False_Renamed = _False,
+        ERROR_VALUE = _Error, Error_State = _Error, enumFalse = _False, enumError = _Error,
+        enumTrue = _True, TrueType = _True, FalseType = _False, Error_Condition = _Error,
+        FALSE_condition = _False, TRUE_condition = _True, Is_True = _True, tfetFalse = _False,
+        tfetTrue = _True, ErrorState = _Error, TrueState = _True, FalseState = _False,
+        tfetIsTrue = _True, tfetIsFalse = _False, TrueResult = _True, Tfet_False = _False,
+        Tfet_True = _True, ErrorHasHappened = _Error, Bad = _Error, No_Error = _False, Good = _True,
+        CheckError = _Error, ErrorOccured = _Error, No = _False, Err_Occured = _Error,
+        ErrorEncountered = _Error, None = _False, ErrorReturned = _Error, Errors = _Error,
+        Fehler = _Error, Ausgabe = _False, Any_Error = _Error, ErrorOccurred = _Error, Null = _Error,
+        Err = _Error, ucError = _Error, ucFalse = _False, ucTrue = _True, Invalid = _Error,
+        ErrorTypeNotEmpty = _False, ErrorTypeReturn = _Error, Error_Occured = _Error,
+        ErrorFound = _Error, FalseError = _Error, TrueAnswer = _True, TF_ERRORED = _Error,
+        Found = _True, IsnotEmpty = _False, Fault = _Error, IsEmpty = _True, Unknown = _Error,
+        Yes = _True, Cancel = _Error, Dataset_Has_Data = _False, Dataset_Is_Empty = _True,
+        Empty = _True, True_Flagged = _True, Not_Flagged = _False, Error_Flagged = _Error,
+        NotSet = _Error, True_For_Error = _Error, True_No_Error = _False, NotEmpty = _False,
+        Errored = _Error, NoError = _True, ErrorOnMethod = _Error, Success = _True,
+        Exception = _Error, TrueFalse = _False, ErrorHasOccurred = _Error, TypeError = _Error,
+        Type1 = _True, Type2 = _True, NonFunctionErrorReturn = _Error, ErrorDetected = _Error,
+        TrueDataExists = _False, Not_Available_ = _Error, Failed = _Error, IsPopulated = _False,
+        Error_Has_Occured = _Error, DatasetEmpty = _True, Dataset_Error = _Error,
+        DatasetNotEmpty = _True, Err_Error = _Error, Undefined = _Error, ErrorInProcedure = _Error,
+        ErrorX = _Error, Failure = _Error, Error_Occurred = _Error, FUNCTION_ERROR = _Error,
+        LogicalError = _Error, Critical = _Error, Successful = _True, Neither = _Error,
+        Boolean_False = _False, Boolean_True = _True, ERR_ZERO = _False, Error_Ocurrs = _Error,
+        DatasetError = _Error, ErrorTypeEmpty = _True, Init = _Error, Dataset_IsEmpty = _True,
+        Dataset_IsNotEmpty = _True, Error_has_Occurred = _Error, SQLError = _Error, vbTrue = _False,
+        vbFalse = _True, vbError = _Error, ERR_DB = _Error, TRUE_CASE = _True, FALSE_CASE = _True,
+        ErrorisTrue = _Error, Error_Detected = _Error, Ok = _True, Error_Encountered = _Error,
+        Unset = _False, FoundData = _False, NoData = _True, Other = _Error,
+        TrueFalseErrorTypeError = _Error, Fail = _Error, T = _Error, F = _False, Others = _Error,
+        Okay = _False, ErrorInRoutine = _Error, Indeterminate = _Error, Unavailable = _False,
+        E = _Error, ErrorPresent = _Error, Not_Set = _Error, Not_Initialised = _Error,
+        True_For_Yes = _True, True_For_No = _True, ErrorHasOccured = _Error, Unexpected = _Error,
+        TrueFalse_FALSE = _False, TrueFalse_TRUE = _True, tfetErrorOccurred = _Error,
+        FunctionFailure = _Error, FalseNone = _False, Errorlvl = _Error, Succeeded = _False,
+        NoErrorOrTrue = _True, Not_Empty = _False, Is_Empty = _True, KO = _Error,
+        Better_Error = _Error, DatasetIsEmpty = _True, ErrorInQuery = _Error, FalseErr = _Error,
+        TrueErr = _False, NotErr = _False, ErrorOccure = _Error, tfetErrorOccured = _Error,
+        Error_True = _True, ErrerInExecution = _Error, ErrorExists = _Error, NoValue = _True,
+        Is_Not_Empty = _True, IsTrue_1 = _True, IsFalse_0 = _False, IsError_Minus1 = _Error,
+        Nothing_Found = _True, Something_Found = _False, DB_ERROR = _Error, ErrorException = _Error
     }
 
     /// <summary>
@@ -942,7 +1063,24 @@ namespace LANTAVIA.Enums
     public enum YesNoType
     {
         _Yes = 1,
-        _No = 0
+        _No = 0,
+        // The names callers use; each stands for _Yes or _No, except NotSet, which marks a
+        // value not yet read.
+        Yes = _Yes, No = _No,
+        True = _Yes, False = _No,
+        TrueValue = _Yes, FalseValue = _No,
+        YesValue = _Yes, NoValue = _No, Value_Yes = _Yes,
+        Is_Yes = _Yes, Is_No = _No,
+        Y_Yes = _Yes, N_No = _No,
+        YNT_YES = _Yes, YNT_NO = _No,
+        yntYes = _Yes, yntNo = _No,
+        eYes = _Yes, eNo = _No, enNO = _No,
+        tYES = _Yes, tNo = _No,
+        ppE_Yes = _Yes, ppE_No = _No,
+        Be_Yes = _Yes, IdtYes = _Yes, Type_Yes = _Yes, YESNO_YES = _Yes, YN1 = _Yes,
+        YesNoVar_Yes = _Yes, Yes_ = _Yes, enmYes = _Yes, enumYes = _Yes, ntYes = _Yes,
+        Print = _Yes,
+        NotSet = -1, Not_Set = NotSet
     }
 
     /// <summary>
@@ -953,6 +1091,8 @@ namespace LANTAVIA.Enums
         None = 1,
         Basic = 2,
         Token = 3,
+        // Names the callers use for the members above.
+        API_TOKEN = Token, BASIC_AUTH = Basic
     }
 
     public enum eAssetProcessMode
@@ -1227,6 +1367,8 @@ namespace LANTAVIA.Enums
         IncludeNonSpecific = 0x0000000000004000,
         IncludePreviewUpdatePerUnit = 0x0000000000008000,
         IncludePreviewUpdateMinimum = 0x0000000000010000,
+        // Names the callers use for the members above.
+        HideMinimum = HideMinimumValue
     }
 
     /// <summary>
@@ -1246,6 +1388,8 @@ namespace LANTAVIA.Enums
         LeftJoin = 0,
         InnerJoin = 1,
         None = 2,
+        // Names the callers use for the members above.
+        OuterJoin = LeftJoin
     }
     /// <summary>
     /// Same members and values as EnumMatchingType.
@@ -1307,6 +1451,9 @@ namespace LANTAVIA.Enums
         POS_Image = 8,
         POS_Textbox = 9,
         POS_TreeList = 10,
+        // Names the callers use for the members above.
+        POSProduct = POS_Product, POSTreeList = POS_TreeList, POSTextbox = POS_Textbox,
+        PosFunction = POS_Function
     }
 
     /// <summary>

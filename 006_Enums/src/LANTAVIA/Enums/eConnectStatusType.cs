@@ -13,6 +13,10 @@ namespace LANTAVIA.Enums
         /// <summary>
         /// Con_Status = 'D'
         /// </summary>
-        Disconnected = 0
+        Disconnected = 0,
+        // Names the callers use for the members above.
+        eConnected = Connected,
+        // Names the callers use for the members above.
+        ecsDisconnected = Disconnected
     }
 }

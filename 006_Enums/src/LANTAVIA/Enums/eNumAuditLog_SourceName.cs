@@ -207,6 +207,10 @@ namespace LANTAVIA.Enums
         Debtor_Journal_Reverse = 111,
         Creditor_Journal_Reverse = 112,
         StockOrder = 113,
-        ManualInvoiceTemplate = 114
+        ManualInvoiceTemplate = 114,
+        // Names the callers use for the members above.
+        Stock_Order = StockOrder, eCustomerOrder = Customer_Order,
+        // Names the callers use for the members above.
+        frmUser = User
     }
 }

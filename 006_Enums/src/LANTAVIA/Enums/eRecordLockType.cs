@@ -298,5 +298,8 @@ namespace LANTAVIA.Enums
         Entity = 276,
         AlternativeCalendar = 277,
         WebImportTemplate = 278,
+        // Names the callers use for the members above.
+        eSALES_ORDER = SalesOrder, Debtor_Journal = DebtorJournal,
+        Creditor_Journal = CreditorJournal
     }
 }

@@ -17,6 +17,8 @@ namespace LANTAVIA.Enums
         SQLServer_2012 = 8,
         SQLServer_2014 = 9,
         SQLServer_2017 = 10,
-        SQLServer_2019 = 11
+        SQLServer_2019 = 11,
+        // Names the callers use for the members above.
+        SQL2000 = SQLServer_2000, SQL2005 = SQLServer_2005
     }
 }

@@ -9,6 +9,9 @@ namespace LANTAVIA.Enums
         Skip = 1,
         LastDay = 2,
         SecondLastDay = 3,
-        FirstDayOfNextMonth = 10
+        FirstDayOfNextMonth = 10,
+        // Names the callers use for the members above.
+        Exact_Day = Undefined, NA = Undefined, Last_Days = LastDay, Only_Specified_Day = Skip,
+        Last_Days_Exclude_Last_Day = SecondLastDay
     }
 }

@@ -22,5 +22,10 @@ namespace LANTAVIA.Enums
         NamedDayOfMonth = 11,
         LastNamedDayOfMonth = 12,
         RunManuallyOnRequest = 13,
+        // Names the callers use for the members above.
+        Day_Of_Month = DayOfMonth,
+        // Names the callers use for the members above.
+        SecondsInterval = IntervalSeconds, None = Undefined, Weekly = DayOfWeek,
+        DayOfMonthNamed = NamedDayOfMonth
     }
 }

@@ -10,6 +10,9 @@ namespace LANTAVIA.Enums
         RunAfter = 2,
         RunOnClosestWeekDay = 3,
         RunOnWeekDayInMonth = 4,
-        DoNotRun = 99
+        DoNotRun = 99,
+        // Names the callers use for the members above.
+        Skip = RunAsNormal, NA = RunAsNormal, None = RunAsNormal, Forward = RunAfter,
+        Comeback = RunAfter, Backward = RunBefore, Anticipate = RunBefore
     }
 }

@@ -9,6 +9,9 @@ namespace LANTAVIA.Enums
         NoWarning = 0,
         Warning = 1,
         WarnAndStop = 2,
-        MandatoryCheckFailed = 3
+        MandatoryCheckFailed = 3,
+        // Names the callers use for the members above.
+        FieldIsValid = NoWarning, FieldDuplicateCanBeOverridden = Warning,
+        FieldDuplicateNotOverridable = WarnAndStop, FieldBlank = MandatoryCheckFailed
     }
 }

@@ -10,6 +10,8 @@ namespace LANTAVIA.Enums
         UpdateSaved = 10,
         SupervisorSaved = 20,
         SecondSuperVerification = 30,
-        SignatureImage = 50
+        SignatureImage = 50,
+        // Names the callers use for the members above.
+        None = Undefined
     }
 }

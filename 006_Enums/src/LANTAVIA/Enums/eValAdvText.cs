@@ -7,6 +7,9 @@ namespace LANTAVIA.Enums
         /// </summary>
         EMPTY = 1,
         NOTEXIST = 2,
-        BOTH = 3
+        BOTH = 3,
+        // Names the callers use for the members above.
+        CheckForValidID = NOTEXIST, Unmatched = NOTEXIST, ValAdvText_NotNull = EMPTY,
+        AllInvalid = BOTH
     }
 }

@@ -6,6 +6,8 @@ namespace LANTAVIA.Enums
     public enum eValStdText
     {
         EMPTY = 1,
-        NOTEMPTY = 2
+        NOTEMPTY = 2,
+        // Names the callers use for the members above.
+        strTextNotEmpty = NOTEMPTY, MustEmpty = EMPTY
     }
 }

@@ -8,6 +8,10 @@ namespace LANTAVIA.Enums
         WithheldAtSource = 1,
         PayEveryTime = 2,
         PayOneTime = 3,
-        Other = 4
+        Other = 4,
+        // Names the callers use for the members above.
+        Pay_Every_Time = PayEveryTime, Pay_One_Time = PayOneTime,
+        // Names the callers use for the members above.
+        At_Source = WithheldAtSource, Others = Other
     }
 }

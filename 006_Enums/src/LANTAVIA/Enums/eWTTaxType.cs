@@ -19,6 +19,8 @@ namespace LANTAVIA.Enums
         Line4b24 = 12,
         Line4b25 = 13,
         Line5 = 14,
-        Line6 = 15
+        Line6 = 15,
+        // Names the callers use for the members above.
+        Others = Line6
     }
 }

@@ -8,6 +8,8 @@ namespace LANTAVIA.Enums
         undefined = 0,
         eParcel = 1,
         tollipec = 2,
-        tollpriority = 3
+        tollpriority = 3,
+        // Names the callers use for the members above.
+        AusPost = eParcel, IPEC = tollipec
     }
 }

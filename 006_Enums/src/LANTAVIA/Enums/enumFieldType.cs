@@ -7,6 +7,13 @@ namespace LANTAVIA.Enums
     {
         _String = 1,
         _Numeric = 2,
-        _Date = 3
+        _Date = 3,
+        // Names the grid column callers pass; each stands for one of the three values above.
+        sqlString = _String,
+        StringField = _String,
+        _SearchCode = _String,
+        LongField = _Numeric,
+        DecimalField = _Numeric,
+        DateField = _Date
     }
 }

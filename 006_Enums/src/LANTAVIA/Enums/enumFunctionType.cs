@@ -9,6 +9,15 @@ namespace LANTAVIA.Enums
         MenuFunction = 2,
         ClientManagedFunction = 10,
         WebMenuFunction = 20,   // Not used in database
-        WebSecurityFunction = 21
+        WebSecurityFunction = 21,
+        // A plain function (not a menu item); 1 is the gap between Unknown and MenuFunction.
+        Function = 1,
+        // Names the callers use for the members above.
+        Menu = MenuFunction, Function_ = Function,
+        // Names the callers use for the members above.
+        Function_Button = Function, WEBMENU = WebMenuFunction, WebAll = WebSecurityFunction,
+        ClientMenu = ClientManagedFunction,
+        // Further function types the security screens list; their numbers are this file's own.
+        FunctionGroup = 3, ConfigAccess = 4, ICSMENU = 5, NotHidden = 6
     }
 }

@@ -17,6 +17,8 @@ namespace LANTAVIA.Enums
         /// <summary>
         /// The special item used as a description.
         /// </summary>
-        Description
+        Description,
+        // Names the callers use for the members above.
+        TextCode1 = Code, TextDescription2 = Description
     }
 }

@@ -16,6 +16,14 @@ namespace LANTAVIA.Enums
         SaveToHTML = 5,
         SaveToImageFormat = 8,
         RealOutputs = 15,
-        AppendedReport = 1024
+        AppendedReport = 1024,
+        // Names the callers use for the members above.
+        Screen = PreviewWindow, Preview = PreviewWindow, Printer = DirectToPrinter,
+        // Names the callers use for the members above.
+        PDF = SaveToPDF, ExportPDF = SaveToPDF, PdfFile = SaveToPDF, PDF_Filestream = SaveToPDF,
+        Stream_PDF = SaveToPDF, eDirectPrinter = DirectToPrinter, iXPrinter = DirectToPrinter,
+        cLANTAVIAFormsOutputDestination_PrintPreview = PreviewWindow,
+        eStandardOutput = PreviewWindow, Stream_HTML = SaveToHTML, ImageStream = SaveToImageFormat,
+        None = Unknown
     }
 }

@@ -119,6 +119,10 @@ namespace LANTAVIA.Enums
         InputVATReport = 15000,
         OutputVATReport = 15001,
         InventoryVATReport = 15002,
+        // Names the callers use for the members above.
+        ManifestLoadPlanLineHaul = Manifest_LoadPlan_LineHaul, Driver_Manifest = DriverManifest,
+        ConsignmentLabel = Consignment_Label, TMSInvoiceSummary = TMS_InvoiceSummary,
+        WMSInvoice = WMS_Invoice, TMSCreditNote = TMS_CreditNote, WMSCreditNote = WMS_CreditNote
     }
     //---END LAGACY ---------------------------------------------------------------------------------------
 }

@@ -9,5 +9,7 @@ namespace LANTAVIA.Enums
         ClientDataWizardReport = 10,
         ClientDataWizardForm = 11,
         ClientDashboard = 20,
+        // A group of web menu items.
+        WebGroup = 30
     }
 }

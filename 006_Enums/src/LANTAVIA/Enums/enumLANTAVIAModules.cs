@@ -29,6 +29,11 @@ namespace LANTAVIA.Enums
         lantaviaMobility = 19,
         lantaviaForeignCurrency = 20,
         lantaviaSMS = 21,
-        lantaviaWebInventory = 22
+        lantaviaWebInventory = 22,
+        // Names the callers use for the members above.
+        LANTAVIA_Manufacturing = lantaviaManufacturing,
+        // Names the callers use for the members above.
+        Warehouse = lantaviaWarehouse, eWarehouse = lantaviaWarehouse, ScreenMobile = lantaviaMobile,
+        LANTAVIA_Remote_Data_Capture = lantaviaMobility
     }
 }

@@ -8,4 +8,6 @@ public enum enumMaximumValueType
     Infinite    = 0,
     Limited     = 1,
     Capped      = 2,
+    // Names the callers use for the members above.
+    MaxSalesOrderQty = Limited, CapMaxSalesOrderQtyAt = Capped, None = Infinite
 }

@@ -10,4 +10,6 @@ public enum enumOverallDataType
     Number  = 2,
     Date    = 3,
     Binary  = 4,
+    // Names the callers use for the members above.
+    Numberate = Number, Stringate = Text, Datetime = Date, CURRENCY = Number, Blob = Binary
 }

@@ -7,5 +7,7 @@ public enum enumOverallWeightCalulationType
     /// </summary>
     Undefined       = 0,
     ByDeadWeight    = 1,
-    ByCubicWeight   = 2
+    ByCubicWeight   = 2,
+    // Names the callers use for the members above.
+    Cubic_calculation = ByCubicWeight
 }

@@ -27,4 +27,6 @@ public enum enumPricingType
     TMS_Costing                  = 100,
     WMS_Costing                  = 101,
     IMS_Costing                  = 102,
+    // Names the callers use for the members above.
+    Micro_LabTestPricing = MicroLabTestPricing
 }

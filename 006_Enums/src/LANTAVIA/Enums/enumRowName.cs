@@ -7,5 +7,7 @@ public enum enumRowName
     /// </summary>
     GrandTotal = 1,
     SubTotalRows = 2,
-    SubSubTotalRows = 3
+    SubSubTotalRows = 3,
+    // Names the callers use for the members above.
+    SubTotal = SubTotalRows, SubSubTotal = SubSubTotalRows
 }

@@ -15,4 +15,10 @@ public enum enumSQLDataType
     bit         = 7,
     smallInt    = 8,
     Binary      = 9,
+    // Names the callers use for the members above.
+    DATE_TIME = dateTime,
+    // Names the callers use for the members above.
+    VarChar = nVarChar, Text = nText, Decimal = decimalNumber, DECIMAL_ = decimalNumber,
+    Image = Binary, BinaryBlob = Binary, TextVariable = nVarChar, IntegerNumber = Int,
+    YesNoBit = bit, ObjectID = bigInt, ObjectString = nVarChar, Text255 = nVarChar
 }

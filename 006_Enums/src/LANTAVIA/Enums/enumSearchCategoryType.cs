@@ -8,5 +8,7 @@ public enum enumSearchCategoryType
     QuickSearch = 1,
     AdvanceSearch = 2,
     ALL = 3,
-    NONE = 4
+    NONE = 4,
+    // Names the callers use for the members above.
+    NA = NONE
 }

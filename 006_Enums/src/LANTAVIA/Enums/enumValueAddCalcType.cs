@@ -7,5 +7,8 @@ public enum enumValueAddCalcType
     /// </summary>
     Undefined     = 0,
     AddPercentage = 1,
-    AddFlatRate   = 2
+    AddFlatRate   = 2,
+    // Names the callers use for the members above.
+    Percent = AddPercentage, Percentage = AddPercentage, FixedPercentage = AddPercentage,
+    Flat = AddFlatRate, FixedAmount = AddFlatRate
 }

@@ -8,5 +8,10 @@ public enum enumWeightBasicChargeMethod
     Undefined = 0,
     AtConsignmentLevel = 1,
     ChargedPerProduct = 2,
-    ChargedPerLine = 3
+    ChargedPerLine = 3,
+    // Names the callers use for the members above.
+    PerConsignment = AtConsignmentLevel, PerConsignmentLine = ChargedPerLine,
+    PerChargeableProduct = ChargedPerProduct, None_1 = AtConsignmentLevel,
+    Use_Num_Weight_Based_Products_2 = ChargedPerProduct,
+    UseNumberOfWeightBasedLines_3 = ChargedPerLine
 }

@@ -16,5 +16,10 @@ public enum eCustOrdPhysicalStatus
     Cancelled           =  8,
     InTransit           =  9,
     Exception           =  10,
-    Merged              =  11
+    Merged              =  11,
+    // Names the callers use for the members above.
+    eDespatched = Despatched,
+    // Names the callers use for the members above.
+    Order_Despatched = Despatched, Order_Picked = Picked, PartialPicked = PartPicked,
+    Void = Cancelled
 }

@@ -32,6 +32,8 @@ namespace LANTAVIA.Enums.Dashboard
         /// Values equal a column span; Col12 is the widest.
         /// </summary>
         Col3 = 3,
+        // A third of the row: the default width of a dashboard tile.
+        Third = 4,
         Col6 = 6,
         Col9 = 9,
         Col12 = 12

@@ -1,0 +1,16 @@
+using System;
+
+namespace LANTAVIA.Entities
+{
+    /// <summary>
+    /// Connection details of a child company database, used to read its accounts and cost centres.
+    /// </summary>
+    public class cls_CompanyChild
+    {
+        public string DatabaseName { get; set; } = "";
+        public string IPAddress { get; set; } = "";
+        public string Password { get; set; } = "";
+        public string PortNumber { get; set; } = "";
+        public string UserName { get; set; } = "";
+    }
+}

@@ -1,0 +1,16 @@
+using System;
+using System.Collections.Generic;
+
+namespace LANTAVIA.Entities
+{
+    /// <summary>
+    /// Creditor payment.
+    /// </summary>
+    public class cls_FMS_CreditorPaymentsHeader
+    {
+        public long ID { get; set; }
+        public DateTime PaymentDate { get; set; }
+        public string PaymentNo { get; set; } = "";
+        public List<cls_FMS_WithholdingTax> WithholdingTax { get; set; } = new List<cls_FMS_WithholdingTax>();
+    }
+}

@@ -1,0 +1,20 @@
+using System;
+using System.Collections.Generic;
+using LANTAVIA.Enums;
+
+namespace LANTAVIA.Entities
+{
+    /// <summary>
+    /// Entity for package.
+    /// </summary>
+    public class cls_WMS_Package
+    {
+        public long ID { get; set; }
+        public List<cls_SalesOrderPackage> PackageLines { get; set; } = new List<cls_SalesOrderPackage>();
+        public long BinLocationID { get; set; }
+        public long PackageNumberID { get; set; }
+        public string PalletNo { get; set; } = "";
+        public YesNoType IncludeSlipSheet { get; set; }
+        public string Barcode { get; set; } = "";
+    }
+}
