@@ -1,0 +1,129 @@
+''' <summary>
+''' A text box that holds a record: the user types a code (or picks one by browsing) and the box
+''' looks it up through its DetailsObject or the parameter rows of ParamName, keeping the ID, code
+''' and description. ID_Changed is raised whenever the ID changes.
+''' </summary>
+Public Class AdvancedTextBox
+    Inherits TextBox
+
+    Public Event ID_Changed(ByVal sender As Object, ByVal e As EventArgs)
+
+    Private ReadOnly _typLookup As New clsAdvancedTextBox
+    Private _sLookedUpText As String = ""
+
+    Public Property CentralHandler As CentralHandlerLibrary.IHandler
+        Get
+            Return _typLookup.CentralHandler
+        End Get
+        Set(ByVal Value As CentralHandlerLibrary.IHandler)
+            _typLookup.CentralHandler = Value
+        End Set
+    End Property
+
+    Public Property DetailsObject As iGetDetails
+        Get
+            Return _typLookup.DetailsObject
+        End Get
+        Set(ByVal Value As iGetDetails)
+            _typLookup.DetailsObject = Value
+        End Set
+    End Property
+
+    Public Property MenuName As String
+        Get
+            Return _typLookup.MenuName
+        End Get
+        Set(ByVal Value As String)
+            _typLookup.MenuName = If(Value, "")
+        End Set
+    End Property
+
+    Public Property ParamName As String
+        Get
+            Return _typLookup.ParamName
+        End Get
+        Set(ByVal Value As String)
+            _typLookup.ParamName = If(Value, "")
+        End Set
+    End Property
+
+    ''' <summary>What the box shows of the record it holds.</summary>
+    Public Property Display As DisplayMode = DisplayMode.Codes
+
+    Public Property Code As String
+        Get
+            Return _typLookup.Code
+        End Get
+        Set(ByVal Value As String)
+            _typLookup.Code = If(Value, "")
+            ShowRecord()
+        End Set
+    End Property
+
+    Public Property Description As String
+        Get
+            Return _typLookup.Description
+        End Get
+        Set(ByVal Value As String)
+            _typLookup.Description = If(Value, "")
+            ShowRecord()
+        End Set
+    End Property
+
+    Public Property ID As Long
+        Get
+            Return _typLookup.ID
+        End Get
+        Set(ByVal Value As Long)
+            If Value = _typLookup.ID Then Exit Property
+            _typLookup.ID = Value
+            RaiseEvent ID_Changed(Me, EventArgs.Empty)
+        End Set
+    End Property
+
+    ''' <summary>Looks the typed text up; when it matches no single record (or bAlwaysBrowse) the user browses.</summary>
+    Public Sub LookupCode(ByVal bAlwaysBrowse As Boolean)
+        Dim lOldID As Long = _typLookup.ID
+        Dim bFound As Boolean = False
+        If Not bAlwaysBrowse AndAlso Me.Text = "" Then
+            _typLookup.Clear()
+        Else
+            If Not bAlwaysBrowse Then bFound = _typLookup.Find(0, Me.Text, Me.Text, If(Display = DisplayMode.Descriptions, eSearchField.Description, eSearchField.Code))
+            If Not bFound Then
+                bFound = _typLookup.Browse(Me, Me.Text)
+                If Not bFound AndAlso Not bAlwaysBrowse Then _typLookup.Clear()
+            End If
+        End If
+        ShowRecord()
+        If _typLookup.ID <> lOldID Then RaiseEvent ID_Changed(Me, EventArgs.Empty)
+    End Sub
+
+    ''' <summary>Loads the record of lID (0: of the ID the box holds) and shows it.</summary>
+    Public Sub PopulateDetails(ByVal lID As Long)
+        Dim lOldID As Long = _typLookup.ID
+        If lID = 0 Then lID = _typLookup.ID
+        If lID = 0 OrElse Not _typLookup.Find(lID, "", "", eSearchField.ID) Then _typLookup.Clear()
+        ShowRecord()
+        If _typLookup.ID <> lOldID Then RaiseEvent ID_Changed(Me, EventArgs.Empty)
+    End Sub
+
+    Private Sub ShowRecord()
+        Select Case Display
+            Case DisplayMode.Descriptions
+                Me.Text = _typLookup.Description
+            Case DisplayMode.Codes_Descriptions
+                Me.Text = If(_typLookup.Description = "", _typLookup.Code, _typLookup.Code & " - " & _typLookup.Description)
+            Case DisplayMode.Invisible
+                Me.Text = ""
+            Case Else
+                Me.Text = _typLookup.Code
+        End Select
+        _sLookedUpText = Me.Text
+    End Sub
+
+    Protected Overrides Sub OnValidated(ByVal e As EventArgs)
+        MyBase.OnValidated(e)
+        If Me.Text <> _sLookedUpText Then LookupCode(False)
+    End Sub
+
+End Class

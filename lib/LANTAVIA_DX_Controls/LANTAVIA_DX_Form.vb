@@ -1,0 +1,18 @@
+''' <summary>The base form of the LANTAVIA screens: an XtraForm wearing the chosen theme.</summary>
+Public Class LANTAVIA_DX_Form
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Private _eTheme As enumTheme = enumTheme.Default
+
+    Public Property Theme As enumTheme
+        Get
+            Return _eTheme
+        End Get
+        Set(ByVal Value As enumTheme)
+            _eTheme = Value
+            Me.LookAndFeel.UseDefaultLookAndFeel = (Value = enumTheme.Default)
+            Me.LookAndFeel.SkinName = SkinName(Value)
+        End Set
+    End Property
+
+End Class

@@ -1,0 +1,322 @@
+Imports System.Drawing.Printing
+Imports System.IO
+
+''' <summary>
+''' Shows, prints and exports printouts. A printout is an array of pages (see PageRenderer) or a
+''' report: its XML with %Column% markers filled from each row of the report's first table (one
+''' page a row). Errors are kept in ErrorException for the caller; unless SuppressErrors is set
+''' they are also shown.
+''' </summary>
+Public Class PrintPreview
+
+    Public Shared Property ErrorException As Exception
+    Public Shared Property SuppressErrors As Boolean
+
+    ''' <summary>The superuser's preview also shows each page's XML.</summary>
+    Public Property EditingMode As Boolean
+    ''' <summary>Drawn across every page when set.</summary>
+    Public Property WatermarkText As String = ""
+    ''' <summary>The copies and collation chosen in ShowPrintDialogLANTAVIAForms.</summary>
+    Public Property LANTAVIAFormsNumberOfCopiesToPrint As Long = 1
+    Public Property LANTAVIAFormsCollateCopies As Boolean
+
+    Private ReadOnly _bSilent As Boolean
+
+    ''' <summary>bSilent: no window or message is shown (unattended printing).</summary>
+    Public Sub New(ByVal bSilent As Boolean)
+        _bSilent = bSilent
+    End Sub
+
+#Region "Preview"
+
+    Public Sub PrintPreview(ByVal sPages() As String, ByVal oParent As Object, ByVal dicImages As IDictionary, ByVal typOptions As PrintingOptions)
+        Try
+            If _bSilent OrElse sPages Is Nothing OrElse sPages.Length = 0 Then Exit Sub
+            Using pdcDocument As PrintDocument = CreateDocument(sPages, dicImages, Nothing), dlgPreview As New PrintPreviewDialog
+                dlgPreview.Document = pdcDocument
+                dlgPreview.Text = If(typOptions IsNot Nothing AndAlso typOptions.ExportOptions.Filename <> "", typOptions.ExportOptions.Filename, "Print Preview")
+                dlgPreview.WindowState = FormWindowState.Maximized
+                If EditingMode Then dlgPreview.Tag = String.Join(vbCrLf, sPages)
+                Dim wndOwner As IWin32Window = TryCast(oParent, IWin32Window)
+                If wndOwner IsNot Nothing Then
+                    dlgPreview.ShowDialog(wndOwner)
+                Else
+                    dlgPreview.ShowDialog()
+                End If
+            End Using
+        Catch ex As Exception
+            ReportError(ex)
+        End Try
+    End Sub
+
+    Public Sub PrintPreview(ByVal sPage As String, ByVal oParent As Object, ByVal dicImages As IDictionary, ByVal typOptions As PrintingOptions)
+        PrintPreview(New String() {sPage}, oParent, dicImages, typOptions)
+    End Sub
+
+    Public Sub PrintPreview(ByVal sReportXML As String, ByVal dtsReport As DataSet, ByVal oParent As Object, ByVal dicImages As IDictionary, ByVal typOptions As PrintingOptions)
+        PrintPreview(ReportPages(sReportXML, dtsReport), oParent, dicImages, typOptions)
+    End Sub
+
+    Public Sub PrintPreview(ByVal typPrintInfo As LANTAVIA.Entities.cls_PrintingInfo_Multiple)
+        Dim dicImages As Hashtable = Nothing
+        PrintPreview(MultiplePages(typPrintInfo, dicImages), typPrintInfo.ParentObject_Optional, dicImages, Nothing)
+    End Sub
+
+#End Region
+
+#Region "Printer"
+
+    Public Sub PrintToPrinter(ByVal sPages() As String, ByVal oParent As Object, ByVal pstSettings As PrinterSettings, ByVal dicImages As IDictionary)
+        Try
+            If sPages Is Nothing OrElse sPages.Length = 0 Then Exit Sub
+            Using pdcDocument As PrintDocument = CreateDocument(sPages, dicImages, pstSettings)
+                pdcDocument.Print()
+            End Using
+        Catch ex As Exception
+            ReportError(ex)
+        End Try
+    End Sub
+
+    Public Sub PrintToPrinter(ByVal sPages() As String, ByVal oParent As Object, ByVal pdcPrinter As PrintDocument, ByVal dicImages As IDictionary)
+        PrintToPrinter(sPages, oParent, If(pdcPrinter Is Nothing, Nothing, pdcPrinter.PrinterSettings), dicImages)
+    End Sub
+
+    ''' <summary>Prints the pages; with bShowDialog the user picks the printer first.</summary>
+    Public Sub PrintToPrinter(ByVal sPages() As String, ByVal oParent As Object, ByVal dicImages As IDictionary, ByVal bShowDialog As Boolean)
+        Dim pstSettings As New PrinterSettings
+        If bShowDialog AndAlso ShowPrintDialog(pstSettings) <> DialogResult.OK Then Exit Sub
+        PrintToPrinter(sPages, oParent, pstSettings, dicImages)
+    End Sub
+
+    Public Sub PrintToPrinter(ByVal sDocument As String, ByVal oParent As Object, ByVal dicImages As IDictionary)
+        PrintToPrinter(New String() {sDocument}, oParent, New PrinterSettings, dicImages)
+    End Sub
+
+    Public Sub PrintToPrinter(ByVal sDocument As String, ByVal oParent As Object, ByVal pstSettings As PrinterSettings, ByVal dicImages As IDictionary)
+        PrintToPrinter(New String() {sDocument}, oParent, pstSettings, dicImages)
+    End Sub
+
+    Public Sub PrintToPrinter(ByVal sReportXML As String, ByVal dtsReport As DataSet, ByVal dicImages As IDictionary, ByVal pstSettings As PrinterSettings)
+        PrintToPrinter(ReportPages(sReportXML, dtsReport), Nothing, pstSettings, dicImages)
+    End Sub
+
+    Public Sub PrintToPrinter(ByVal typPrintInfo As LANTAVIA.Entities.cls_PrintingInfo_Multiple, ByVal pstSettings As PrinterSettings)
+        Dim dicImages As Hashtable = Nothing
+        PrintToPrinter(MultiplePages(typPrintInfo, dicImages), typPrintInfo.ParentObject_Optional, pstSettings, dicImages)
+    End Sub
+
+    Public Function ShowPrintDialog(ByVal pstSettings As PrinterSettings) As DialogResult
+        Try
+            If _bSilent Then Return DialogResult.Cancel
+            Using dlgPrint As New PrintDialog
+                dlgPrint.PrinterSettings = pstSettings
+                dlgPrint.UseEXDialog = True
+                Return dlgPrint.ShowDialog()
+            End Using
+        Catch ex As Exception
+            ReportError(ex)
+            Return DialogResult.Cancel
+        End Try
+    End Function
+
+    ''' <summary>As ShowPrintDialog, keeping the copies and collation chosen for the LANTAVIA forms.</summary>
+    Public Function ShowPrintDialogLANTAVIAForms(ByVal pstSettings As PrinterSettings) As DialogResult
+        Dim dlgResult As DialogResult = ShowPrintDialog(pstSettings)
+        If dlgResult = DialogResult.OK Then
+            LANTAVIAFormsNumberOfCopiesToPrint = pstSettings.Copies
+            LANTAVIAFormsCollateCopies = pstSettings.Collate
+        End If
+        Return dlgResult
+    End Function
+
+#End Region
+
+#Region "Files"
+
+    Public Sub PrintToPDF(ByVal sPathAndFile As String, ByVal sPages() As String, ByVal oParent As Object, ByVal dicImages As IDictionary, Optional ByVal typOptions As PrintingOptions = Nothing)
+        Try
+            Using fstPDF As New FileStream(sPathAndFile, FileMode.Create, FileAccess.Write)
+                WritePDF(sPages, dicImages, fstPDF)
+            End Using
+        Catch ex As Exception
+            ReportError(ex)
+        End Try
+    End Sub
+
+    Public Sub PrintToPDF(ByVal sReportXML As String, ByVal dtsReport As DataSet, ByVal oParent As Object, ByVal dicImages As IDictionary, ByVal sPathAndFile As String)
+        PrintToPDF(sPathAndFile, ReportPages(sReportXML, dtsReport), oParent, dicImages)
+    End Sub
+
+    Public Function PrintToStream(ByVal eType As EnumExportType, ByVal sPages() As String, ByVal oParent As Object, ByVal dicImages As IDictionary, ByVal typOptions As PrintingOptions) As MemoryStream
+        Dim mstResult As New MemoryStream
+        PrintTo(eType, sPages, oParent, dicImages, "", mstResult, typOptions)
+        Return mstResult
+    End Function
+
+    ''' <summary>Writes the pages as eType to sPathAndFile, or to mstStream when no file is named.</summary>
+    Public Sub PrintTo(ByVal eType As EnumExportType, ByVal sPages() As String, ByVal oParent As Object, ByVal dicImages As IDictionary, ByVal sPathAndFile As String, ByRef mstStream As MemoryStream, ByVal typOptions As PrintingOptions)
+        Try
+            If mstStream Is Nothing Then mstStream = New MemoryStream
+            Dim stmTarget As Stream = mstStream
+            If If(sPathAndFile, "") <> "" Then stmTarget = New FileStream(sPathAndFile, FileMode.Create, FileAccess.Write)
+            Try
+                If eType = EnumExportType.PNG Then
+                    Using bmpPage As Bitmap = RenderPage(sPages(0), dicImages)
+                        bmpPage.Save(stmTarget, Imaging.ImageFormat.Png)
+                    End Using
+                Else
+                    WritePDF(sPages, dicImages, stmTarget)
+                End If
+            Finally
+                If stmTarget IsNot mstStream Then stmTarget.Dispose()
+            End Try
+            mstStream.Position = 0
+        Catch ex As Exception
+            ReportError(ex)
+        End Try
+    End Sub
+
+    Public Sub PrintTo(ByVal eType As EnumExportType, ByVal sReportXML As String, ByVal dtsReport As DataSet, ByVal oParent As Object, ByVal dicImages As IDictionary, ByVal sPathAndFile As String, ByRef mstStream As MemoryStream, ByVal typOptions As PrintingOptions)
+        PrintTo(eType, ReportPages(sReportXML, dtsReport), oParent, dicImages, sPathAndFile, mstStream, typOptions)
+    End Sub
+
+    ''' <summary>Writes all the reports of typPrintInfo into one PDF file.</summary>
+    Public Sub ExportTo(ByVal typPrintInfo As LANTAVIA.Entities.cls_PrintingInfo_Multiple, ByVal sPathAndFile As String)
+        Dim dicImages As Hashtable = Nothing
+        PrintToPDF(sPathAndFile, MultiplePages(typPrintInfo, dicImages), typPrintInfo.ParentObject_Optional, dicImages)
+    End Sub
+
+#End Region
+
+#Region "Rendering"
+
+    Private Function CreateDocument(ByVal sPages() As String, ByVal dicImages As IDictionary, ByVal pstSettings As PrinterSettings) As PrintDocument
+        Dim pdcDocument As New PrintDocument
+        If pstSettings IsNot Nothing Then pdcDocument.PrinterSettings = pstSettings
+        Dim iNextPage As Integer = 0
+        AddHandler pdcDocument.BeginPrint, Sub(sender As Object, e As PrintEventArgs) iNextPage = 0
+        AddHandler pdcDocument.PrintPage, Sub(sender As Object, e As PrintPageEventArgs)
+                                              PageRenderer.DrawPage(e.Graphics, sPages(iNextPage), dicImages, WatermarkText)
+                                              iNextPage += 1
+                                              e.HasMorePages = iNextPage < sPages.Length
+                                          End Sub
+        Return pdcDocument
+    End Function
+
+    ''' <summary>An A4 page drawn at 150 dots an inch.</summary>
+    Private Function RenderPage(ByVal sPage As String, ByVal dicImages As IDictionary) As Bitmap
+        Const iDPI As Integer = 150
+        Dim bmpPage As New Bitmap(CInt(210 / 25.4 * iDPI), CInt(297 / 25.4 * iDPI))
+        bmpPage.SetResolution(iDPI, iDPI)
+        Using g As Graphics = Graphics.FromImage(bmpPage)
+            g.Clear(Color.White)
+            PageRenderer.DrawPage(g, sPage, dicImages, WatermarkText)
+        End Using
+        Return bmpPage
+    End Function
+
+    Private Sub WritePDF(ByVal sPages() As String, ByVal dicImages As IDictionary, ByVal stmTarget As Stream)
+        Using pdfDocument As New PdfSharp.Pdf.PdfDocument
+            For Each sPage As String In sPages
+                Dim pdfPage As PdfSharp.Pdf.PdfPage = pdfDocument.AddPage()
+                pdfPage.Width = PdfSharp.Drawing.XUnit.FromMillimeter(210)
+                pdfPage.Height = PdfSharp.Drawing.XUnit.FromMillimeter(297)
+                Using bmpPage As Bitmap = RenderPage(sPage, dicImages), mstImage As New MemoryStream
+                    bmpPage.Save(mstImage, Imaging.ImageFormat.Png)
+                    mstImage.Position = 0
+                    Using xgrPage As PdfSharp.Drawing.XGraphics = PdfSharp.Drawing.XGraphics.FromPdfPage(pdfPage), ximPage As PdfSharp.Drawing.XImage = PdfSharp.Drawing.XImage.FromStream(mstImage)
+                        xgrPage.DrawImage(ximPage, 0, 0, pdfPage.Width.Point, pdfPage.Height.Point)
+                    End Using
+                End Using
+            Next
+            pdfDocument.Save(stmTarget, False)
+        End Using
+    End Sub
+
+    ''' <summary>One page a row of the report's first table, its %Column% markers filled from the row.</summary>
+    Private Shared Function ReportPages(ByVal sReportXML As String, ByVal dtsReport As DataSet) As String()
+        Dim lstPages As New List(Of String)
+        If dtsReport IsNot Nothing AndAlso dtsReport.Tables.Count > 0 AndAlso dtsReport.Tables(0).Rows.Count > 0 Then
+            Dim dtbRows As DataTable = dtsReport.Tables(0)
+            For Each drwRow As DataRow In dtbRows.Rows
+                Dim sPage As String = sReportXML
+                For Each dclColumn As DataColumn In dtbRows.Columns
+                    sPage = Replace(sPage, "%" & dclColumn.ColumnName & "%", Security.SecurityElement.Escape(drwRow(dclColumn).ToString), , , CompareMethod.Text)
+                Next
+                lstPages.Add(sPage)
+            Next
+        Else
+            lstPages.Add(sReportXML)
+        End If
+        Return lstPages.ToArray
+    End Function
+
+    Private Shared Function MultiplePages(ByVal typPrintInfo As LANTAVIA.Entities.cls_PrintingInfo_Multiple, ByRef dicImages As Hashtable) As String()
+        Dim lstPages As New List(Of String)
+        dicImages = New Hashtable
+        For Each typReport As LANTAVIA.Entities.cls_PrintingInfo_Multiple.cls_ReportInfo In typPrintInfo.ReportInfo
+            lstPages.AddRange(ReportPages(typReport._ReportXML, typReport.ReportDataset))
+            If typReport.ReportImages IsNot Nothing Then
+                For Each dnyImage As DictionaryEntry In typReport.ReportImages
+                    dicImages(dnyImage.Key) = dnyImage.Value
+                Next
+            End If
+        Next
+        Return lstPages.ToArray
+    End Function
+
+    Private Sub ReportError(ByVal ex As Exception)
+        ErrorException = ex
+        If Not SuppressErrors AndAlso Not _bSilent AndAlso Environment.UserInteractive Then
+            MessageBox.Show(ex.Message, "Printing", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        End If
+    End Sub
+
+#End Region
+
+End Class
+
+''' <summary>Text measuring shared by the print classes.</summary>
+Public Class PrintPreview_CommonFunction
+
+    ''' <summary>
+    ''' Measures how much of sText fits in a box dWidth wide and dHeight high with fntFont, in the
+    ''' units of grGraphics (a Graphics, or a printing graphics with a PageUnit). iChars gets the
+    ''' number of characters that fit (0 when none do), sizMeasured the size they take, and the
+    ''' fitting text is returned.
+    ''' </summary>
+    Public Shared Function GetWrapText(ByRef sizMeasured As SizeF, ByVal sText As String, ByVal dWidth As Double, ByVal dHeight As Double, ByVal grGraphics As Object, ByVal fntFont As Font, ByRef iChars As Integer) As String
+        iChars = 0
+        If String.IsNullOrEmpty(sText) OrElse dWidth <= 0 OrElse dHeight <= 0 Then Return ""
+        Dim g As Graphics = TryCast(grGraphics, Graphics)
+        Dim bmpScratch As Bitmap = Nothing
+        Try
+            If g Is Nothing Then
+                bmpScratch = New Bitmap(1, 1)
+                g = Graphics.FromImage(bmpScratch)
+                g.PageUnit = UnitOf(grGraphics)
+            End If
+            Dim iLines As Integer
+            Using sfmWrap As New StringFormat(StringFormatFlags.LineLimit)
+                sizMeasured = g.MeasureString(sText, fntFont, New SizeF(CSng(dWidth), CSng(dHeight)), sfmWrap, iChars, iLines)
+            End Using
+            Return sText.Substring(0, iChars)
+        Finally
+            If bmpScratch IsNot Nothing Then
+                g.Dispose()
+                bmpScratch.Dispose()
+            End If
+        End Try
+    End Function
+
+    ''' <summary>The GraphicsUnit named by the PageUnit of a printing graphics (millimetres when it has none).</summary>
+    Private Shared Function UnitOf(ByVal grGraphics As Object) As GraphicsUnit
+        Try
+            Dim sUnit As String = grGraphics.PageUnit.ToString
+            Return CType([Enum].Parse(GetType(GraphicsUnit), sUnit, True), GraphicsUnit)
+        Catch
+            Return GraphicsUnit.Millimeter
+        End Try
+    End Function
+
+End Class

@@ -1,0 +1,1767 @@
+' Stand-in for DevExpress on plain Windows Forms: DevExpress.XtraGrid.Views (BaseView, ColumnView, GridView, their options,
+' event arguments and hit info). The view drives the DataGridView of its GridControl; only the members the project calls are here.
+Imports DevExpress.Utils
+Imports DevExpress.XtraEditors.Repository
+Imports DevExpress.XtraGrid.Columns
+Imports DevExpress.XtraGrid.Views.Grid
+Imports DevExpress.XtraGrid.Views.Grid.ViewInfo
+
+Namespace DevExpress.XtraGrid.Views.Base
+
+    Public Enum ShowFilterPanelMode
+        [Default] = 0
+        ShowAlways = 1
+        Never = 2
+    End Enum
+
+    Public Class CellValueChangedEventArgs
+        Inherits EventArgs
+        Public Sub New(ByVal iRowHandle As Integer, ByVal oColumn As GridColumn, ByVal oValue As Object)
+            RowHandle = iRowHandle : Column = oColumn : Value = oValue
+        End Sub
+        Public ReadOnly Property RowHandle As Integer
+        Public ReadOnly Property Column As GridColumn
+        Public ReadOnly Property Value As Object
+    End Class
+    Public Delegate Sub CellValueChangedEventHandler(ByVal sender As Object, ByVal e As CellValueChangedEventArgs)
+
+    Public Class FocusedRowChangedEventArgs
+        Inherits EventArgs
+        Public Sub New(ByVal iPrev As Integer, ByVal iFocused As Integer)
+            PrevFocusedRowHandle = iPrev : FocusedRowHandle = iFocused
+        End Sub
+        Public ReadOnly Property PrevFocusedRowHandle As Integer
+        Public ReadOnly Property FocusedRowHandle As Integer
+    End Class
+    Public Delegate Sub FocusedRowChangedEventHandler(ByVal sender As Object, ByVal e As FocusedRowChangedEventArgs)
+
+    Public Class FocusedColumnChangedEventArgs
+        Inherits EventArgs
+        Public Sub New(ByVal oPrev As GridColumn, ByVal oFocused As GridColumn)
+            PrevFocusedColumn = oPrev : FocusedColumn = oFocused
+        End Sub
+        Public ReadOnly Property PrevFocusedColumn As GridColumn
+        Public ReadOnly Property FocusedColumn As GridColumn
+    End Class
+    Public Delegate Sub FocusedColumnChangedEventHandler(ByVal sender As Object, ByVal e As FocusedColumnChangedEventArgs)
+
+    Public Class BaseContainerValidateEditorEventArgs
+        Inherits EventArgs
+        Public Sub New(ByVal oValue As Object)
+            Value = oValue
+        End Sub
+        Public Property Value As Object
+        Public Property Valid As Boolean = True
+        Public Property ErrorText As String = ""
+    End Class
+    Public Delegate Sub BaseContainerValidateEditorEventHandler(ByVal sender As Object, ByVal e As BaseContainerValidateEditorEventArgs)
+
+    Public Class ValidateRowEventArgs
+        Inherits EventArgs
+        Public Sub New(ByVal iRowHandle As Integer, ByVal oRow As Object)
+            RowHandle = iRowHandle : Row = oRow
+        End Sub
+        Public ReadOnly Property RowHandle As Integer
+        Public ReadOnly Property Row As Object
+        Public Property Valid As Boolean = True
+        Public Property ErrorText As String = ""
+    End Class
+    Public Delegate Sub ValidateRowEventHandler(ByVal sender As Object, ByVal e As ValidateRowEventArgs)
+
+    Public Class InitNewRowEventArgs
+        Inherits EventArgs
+        Public Sub New(ByVal iRowHandle As Integer)
+            RowHandle = iRowHandle
+        End Sub
+        Public ReadOnly Property RowHandle As Integer
+    End Class
+    Public Delegate Sub InitNewRowEventHandler(ByVal sender As Object, ByVal e As InitNewRowEventArgs)
+
+    Public Class CustomColumnDisplayTextEventArgs
+        Inherits EventArgs
+        Public Sub New(ByVal iListIndex As Integer, ByVal oColumn As GridColumn, ByVal oValue As Object, ByVal sText As String)
+            ListSourceRowIndex = iListIndex : Column = oColumn : Value = oValue : DisplayText = sText
+        End Sub
+        Public ReadOnly Property ListSourceRowIndex As Integer
+        Public ReadOnly Property Column As GridColumn
+        Public ReadOnly Property Value As Object
+        Public Property DisplayText As String
+    End Class
+    Public Delegate Sub CustomColumnDisplayTextEventHandler(ByVal sender As Object, ByVal e As CustomColumnDisplayTextEventArgs)
+
+    Public Class CustomRowCellEditEventArgs
+        Inherits EventArgs
+        Public Sub New(ByVal iRowHandle As Integer, ByVal oColumn As GridColumn, ByVal oItem As RepositoryItem)
+            RowHandle = iRowHandle : Column = oColumn : RepositoryItem = oItem
+        End Sub
+        Public ReadOnly Property RowHandle As Integer
+        Public ReadOnly Property Column As GridColumn
+        Public Property RepositoryItem As RepositoryItem
+    End Class
+    Public Delegate Sub CustomRowCellEditEventHandler(ByVal sender As Object, ByVal e As CustomRowCellEditEventArgs)
+
+    Public Class RowCellStyleEventArgs
+        Inherits EventArgs
+        Public Sub New(ByVal iRowHandle As Integer, ByVal oColumn As GridColumn, ByVal oValue As Object, ByVal oAppearance As AppearanceObject)
+            RowHandle = iRowHandle : Column = oColumn : CellValue = oValue : Appearance = oAppearance
+        End Sub
+        Public ReadOnly Property RowHandle As Integer
+        Public ReadOnly Property Column As GridColumn
+        Public ReadOnly Property CellValue As Object
+        Public ReadOnly Property Appearance As AppearanceObject
+    End Class
+    Public Delegate Sub RowCellStyleEventHandler(ByVal sender As Object, ByVal e As RowCellStyleEventArgs)
+
+    Public Class RowObjectEventArgs
+        Inherits EventArgs
+        Public Sub New(ByVal iRowHandle As Integer, ByVal oRow As Object)
+            RowHandle = iRowHandle : Row = oRow
+        End Sub
+        Public ReadOnly Property RowHandle As Integer
+        Public ReadOnly Property Row As Object
+    End Class
+
+    ''' <summary>The base of the grid views: the owning GridControl and a name.</summary>
+    Public Class BaseView
+        Inherits Component
+        Implements ISupportInitialize
+        Private _grid As GridControl
+        Public Property Name As String = ""
+        Public Property Tag As Object
+        Public Property ViewCaption As String = ""
+        Public Property DetailHeight As Integer = 350
+        Public ReadOnly Property Appearance As New GridViewAppearances
+        Public ReadOnly Property PaintAppearance As New GridViewAppearances
+        Public Event DataSourceChanged As EventHandler
+        Public Event Click As EventHandler
+        Public Event DoubleClick As EventHandler
+        Public Event KeyDown As KeyEventHandler
+        Public Event KeyUp As KeyEventHandler
+        Public Event KeyPress As KeyPressEventHandler
+        Public Event MouseDown As MouseEventHandler
+        Public Event MouseUp As MouseEventHandler
+        Public Event MouseMove As MouseEventHandler
+        Public Event GotFocus As EventHandler
+        Public Event LostFocus As EventHandler
+
+        Public Property GridControl As GridControl
+            Get
+                Return _grid
+            End Get
+            Set(value As GridControl)
+                _grid = value
+            End Set
+        End Property
+
+        Friend ReadOnly Property InnerGrid As DataGridView
+            Get
+                Return If(_grid IsNot Nothing AndAlso _grid.MainView Is Me, _grid.Grid, Nothing)
+            End Get
+        End Property
+
+        Friend Overridable Sub Attach(ByVal grid As GridControl)
+            _grid = grid
+            Dim g = grid.Grid
+            AddHandler g.Click, AddressOf Grid_Click
+            AddHandler g.DoubleClick, AddressOf Grid_DoubleClick
+            AddHandler g.KeyDown, AddressOf Grid_KeyDown
+            AddHandler g.KeyUp, AddressOf Grid_KeyUp
+            AddHandler g.KeyPress, AddressOf Grid_KeyPress
+            AddHandler g.MouseDown, AddressOf Grid_MouseDown
+            AddHandler g.MouseUp, AddressOf Grid_MouseUp
+            AddHandler g.MouseMove, AddressOf Grid_MouseMove
+            AddHandler g.GotFocus, AddressOf Grid_GotFocus
+            AddHandler g.LostFocus, AddressOf Grid_LostFocus
+        End Sub
+        Friend Overridable Sub Detach()
+            If _grid Is Nothing Then Exit Sub
+            Dim g = _grid.Grid
+            RemoveHandler g.Click, AddressOf Grid_Click
+            RemoveHandler g.DoubleClick, AddressOf Grid_DoubleClick
+            RemoveHandler g.KeyDown, AddressOf Grid_KeyDown
+            RemoveHandler g.KeyUp, AddressOf Grid_KeyUp
+            RemoveHandler g.KeyPress, AddressOf Grid_KeyPress
+            RemoveHandler g.MouseDown, AddressOf Grid_MouseDown
+            RemoveHandler g.MouseUp, AddressOf Grid_MouseUp
+            RemoveHandler g.MouseMove, AddressOf Grid_MouseMove
+            RemoveHandler g.GotFocus, AddressOf Grid_GotFocus
+            RemoveHandler g.LostFocus, AddressOf Grid_LostFocus
+        End Sub
+        Private Sub Grid_Click(sender As Object, e As EventArgs)
+            RaiseEvent Click(Me, e)
+        End Sub
+        Private Sub Grid_DoubleClick(sender As Object, e As EventArgs)
+            RaiseEvent DoubleClick(Me, e)
+        End Sub
+        Private Sub Grid_KeyDown(sender As Object, e As KeyEventArgs)
+            RaiseEvent KeyDown(Me, e)
+        End Sub
+        Private Sub Grid_KeyUp(sender As Object, e As KeyEventArgs)
+            RaiseEvent KeyUp(Me, e)
+        End Sub
+        Private Sub Grid_KeyPress(sender As Object, e As KeyPressEventArgs)
+            RaiseEvent KeyPress(Me, e)
+        End Sub
+        Private Sub Grid_MouseDown(sender As Object, e As MouseEventArgs)
+            RaiseEvent MouseDown(Me, e)
+        End Sub
+        Private Sub Grid_MouseUp(sender As Object, e As MouseEventArgs)
+            RaiseEvent MouseUp(Me, e)
+        End Sub
+        Private Sub Grid_MouseMove(sender As Object, e As MouseEventArgs)
+            RaiseEvent MouseMove(Me, e)
+        End Sub
+        Private Sub Grid_GotFocus(sender As Object, e As EventArgs)
+            RaiseEvent GotFocus(Me, e)
+        End Sub
+        Private Sub Grid_LostFocus(sender As Object, e As EventArgs)
+            RaiseEvent LostFocus(Me, e)
+        End Sub
+
+        Friend Overridable Sub OnDataSourceChanged()
+            RaiseEvent DataSourceChanged(Me, EventArgs.Empty)
+        End Sub
+
+        Public Overridable Sub RefreshData()
+            If InnerGrid IsNot Nothing Then InnerGrid.Refresh()
+        End Sub
+        Public Sub Focus()
+            If _grid IsNot Nothing Then _grid.Focus()
+        End Sub
+        Public Sub Invalidate()
+            If InnerGrid IsNot Nothing Then InnerGrid.Invalidate()
+        End Sub
+        Public Overridable Sub LayoutChanged()
+        End Sub
+        Public Overridable Sub BeginUpdate()
+        End Sub
+        Public Overridable Sub EndUpdate()
+        End Sub
+        Public Sub BeginDataUpdate()
+            BeginUpdate()
+        End Sub
+        Public Sub EndDataUpdate()
+            EndUpdate()
+        End Sub
+        Public Sub BeginInit() Implements ISupportInitialize.BeginInit
+            BeginUpdate()
+        End Sub
+        Public Sub EndInit() Implements ISupportInitialize.EndInit
+            EndUpdate()
+        End Sub
+    End Class
+
+    Public Class ColumnViewOptionsBehavior
+        Friend Owner As ColumnView
+        Private _editable As Boolean = True, _readOnly As Boolean
+        Public Property Editable As Boolean
+            Get
+                Return _editable
+            End Get
+            Set(value As Boolean)
+                _editable = value : Owner?.ColumnsChanged()
+            End Set
+        End Property
+        Public Property [ReadOnly] As Boolean
+            Get
+                Return _readOnly
+            End Get
+            Set(value As Boolean)
+                _readOnly = value : Owner?.ColumnsChanged()
+            End Set
+        End Property
+        Public Property FocusLeaveOnTab As Boolean
+        Public Property AutoPopulateColumns As Boolean = True
+        Public Property AllowAddRows As DefaultBoolean
+        Public Property AllowDeleteRows As DefaultBoolean
+        Public Property EditorShowMode As DevExpress.Utils.EditorShowMode
+        Public Property ImmediateUpdateRowPosition As Boolean = True
+        Public Property AutoSelectAllInEditor As Boolean = True
+        Public Property AllowIncrementalSearch As Boolean
+        Public Property CacheValuesOnRowUpdating As Integer
+        Public Property KeepFocusedRowOnUpdate As Boolean = True
+        Public Property AutoExpandAllGroups As Boolean
+        Public Property AllowFixedGroups As DefaultBoolean
+        Public Property AllowPartialRedrawOnScrolling As Boolean
+        Public Property CopyToClipboardWithColumnHeaders As Boolean = True
+        Public Property SmartVertScrollBar As Boolean = True
+    End Class
+
+    Public Class ColumnViewOptionsView
+        Friend Owner As ColumnView
+        Public Property ShowFilterPanelMode As ShowFilterPanelMode
+        Public Property ShowViewCaption As Boolean
+        Public Property AnimationType As Integer
+    End Class
+
+    Public Class ColumnViewOptionsSelection
+        Friend Owner As ColumnView
+        Private _multi As Boolean
+        Public Property MultiSelect As Boolean
+            Get
+                Return _multi
+            End Get
+            Set(value As Boolean)
+                _multi = value : Owner?.ColumnsChanged()
+            End Set
+        End Property
+        Public Property EnableAppearanceFocusedCell As Boolean = True
+        Public Property EnableAppearanceFocusedRow As Boolean = True
+        Public Property EnableAppearanceHideSelection As Boolean = True
+        Public Property InvertSelection As Boolean
+        Public Property UseIndicatorForSelection As Boolean = True
+        Public Property MultiSelectMode As GridMultiSelectMode
+        Public Property ShowCheckBoxSelectorInColumnHeader As DefaultBoolean
+        Public Property CheckBoxSelectorColumnWidth As Integer
+        Public Property ResetSelectionClickOutsideCheckboxSelector As Boolean
+    End Class
+
+    Public Class ColumnViewOptionsFilter
+        Public Property AllowFilterEditor As Boolean = True
+        Public Property AllowColumnMRUFilterList As Boolean = True
+        Public Property AllowMRUFilterList As Boolean = True
+        Public Property ShowAllTableValuesInFilterPopup As Boolean
+        Public Property AllowFilterIncrementalSearch As Boolean = True
+    End Class
+
+    Public Class ColumnViewOptionsFind
+        Public Property AlwaysVisible As Boolean
+        Public Property FindNullPrompt As String = ""
+        Public Property ShowFindButton As Boolean = True
+    End Class
+
+    ''' <summary>A view with columns over the rows of the data source.</summary>
+    Public Class ColumnView
+        Inherits BaseView
+        Private ReadOnly _columns As GridColumnCollection
+        Private ReadOnly _formatConditions As New StyleFormatConditionCollection
+        Private ReadOnly _sortInfo As GridColumnSortInfoCollection
+        Private _update As Integer
+        Private _pendingColumns As Boolean
+        Private _focusedRow As Integer = GridControl.InvalidRowHandle
+        Private _focusedColumn As GridColumn
+        Private _syncing As Integer
+        Private _lastAddedRow As Integer = GridControl.InvalidRowHandle
+        Private _hookedList As IBindingList
+        Private ReadOnly _expressionCache As New Dictionary(Of String, HashSet(Of Object))
+        Friend ReadOnly _optionsBehavior As New ColumnViewOptionsBehavior
+        Friend ReadOnly _optionsSelection As New ColumnViewOptionsSelection
+
+        Public Event CellValueChanged As CellValueChangedEventHandler
+        Public Event CellValueChanging As CellValueChangedEventHandler
+        Public Event FocusedRowChanged As FocusedRowChangedEventHandler
+        Public Event FocusedColumnChanged As FocusedColumnChangedEventHandler
+        Public Event ShowingEditor As CancelEventHandler
+        Public Event ShownEditor As EventHandler
+        Public Event HiddenEditor As EventHandler
+        Public Event ValidatingEditor As BaseContainerValidateEditorEventHandler
+        Public Event ValidateRow As ValidateRowEventHandler
+        Public Event InitNewRow As InitNewRowEventHandler
+        Public Event CustomColumnDisplayText As CustomColumnDisplayTextEventHandler
+        Public Event CustomRowCellEdit As CustomRowCellEditEventHandler
+        Public Event SelectionChanged As EventHandler
+        Public Event ColumnFilterChanged As EventHandler
+        Public Event EndSorting As EventHandler
+        Public Event RowUpdated As EventHandler
+        Public Event RowDeleted As EventHandler
+
+        Public Sub New()
+            _columns = New GridColumnCollection(Me)
+            _sortInfo = New GridColumnSortInfoCollection(Me)
+            _optionsBehavior.Owner = Me
+            _optionsSelection.Owner = Me
+            AddHandler _formatConditions.CollectionChanged, Sub() Invalidate()
+        End Sub
+
+        Public ReadOnly Property Columns As GridColumnCollection
+            Get
+                Return _columns
+            End Get
+        End Property
+        Public ReadOnly Property FormatConditions As StyleFormatConditionCollection
+            Get
+                Return _formatConditions
+            End Get
+        End Property
+        Public ReadOnly Property SortInfo As GridColumnSortInfoCollection
+            Get
+                Return _sortInfo
+            End Get
+        End Property
+        Public ReadOnly Property OptionsBehavior As ColumnViewOptionsBehavior
+            Get
+                Return _optionsBehavior
+            End Get
+        End Property
+        Public ReadOnly Property OptionsSelection As ColumnViewOptionsSelection
+            Get
+                Return _optionsSelection
+            End Get
+        End Property
+        Public ReadOnly Property OptionsFilter As New ColumnViewOptionsFilter
+        Public ReadOnly Property OptionsFind As New ColumnViewOptionsFind
+        Public Property ActiveFilterEnabled As Boolean = True
+        Public Property ActiveFilterString As String = ""
+        Public ReadOnly Property VisibleColumns As List(Of GridColumn)
+            Get
+                Return _columns.Where(Function(c) c.Visible).OrderBy(Function(c) c.VisibleIndex).ToList()
+            End Get
+        End Property
+        Public ReadOnly Property SortedColumns As List(Of GridColumn)
+            Get
+                Return _sortInfo.Select(Function(s) s.Column).ToList()
+            End Get
+        End Property
+        Public ReadOnly Property DataController As DataControllerInfo
+            Get
+                Return New DataControllerInfo(Me)
+            End Get
+        End Property
+
+        Public Class DataControllerInfo
+            Private ReadOnly _view As ColumnView
+            Public Sub New(ByVal view As ColumnView)
+                _view = view
+            End Sub
+            Public ReadOnly Property DataSource As Object
+                Get
+                    Return If(_view.GridControl IsNot Nothing, _view.GridControl.DataSource, Nothing)
+                End Get
+            End Property
+            Public ReadOnly Property ListSourceRowCount As Integer
+                Get
+                    Return _view.RowCount
+                End Get
+            End Property
+        End Class
+
+#Region "rows"
+        Friend Function GetList() As IList
+            If GridControl Is Nothing Then Return Nothing
+            Return GridControl.GetList()
+        End Function
+
+        Public ReadOnly Property RowCount As Integer
+            Get
+                Dim lst = GetList()
+                Return If(lst Is Nothing, 0, lst.Count)
+            End Get
+        End Property
+        Public ReadOnly Property DataRowCount As Integer
+            Get
+                Return RowCount
+            End Get
+        End Property
+
+        Private Function ResolveHandle(ByVal iRowHandle As Integer) As Integer
+            If iRowHandle = GridControl.NewItemRowHandle Then Return _lastAddedRow
+            Return iRowHandle
+        End Function
+
+        Public Function IsValidRowHandle(ByVal iRowHandle As Integer) As Boolean
+            iRowHandle = ResolveHandle(iRowHandle)
+            Return iRowHandle >= 0 AndAlso iRowHandle < RowCount
+        End Function
+        Public Function IsDataRow(ByVal iRowHandle As Integer) As Boolean
+            Return IsValidRowHandle(iRowHandle)
+        End Function
+        Public Function IsNewItemRow(ByVal iRowHandle As Integer) As Boolean
+            Return iRowHandle = GridControl.NewItemRowHandle
+        End Function
+        Public Function IsGroupRow(ByVal iRowHandle As Integer) As Boolean
+            Return False
+        End Function
+
+        ''' <summary>The list item (a DataRowView for tables) at the row handle.</summary>
+        Public Function GetRow(ByVal iRowHandle As Integer) As Object
+            iRowHandle = ResolveHandle(iRowHandle)
+            Dim lst = GetList()
+            If lst Is Nothing OrElse iRowHandle < 0 OrElse iRowHandle >= lst.Count Then Return Nothing
+            Return lst(iRowHandle)
+        End Function
+        Public Function GetDataRow(ByVal iRowHandle As Integer) As DataRow
+            Dim o = GetRow(iRowHandle)
+            If TypeOf o Is DataRowView Then Return CType(o, DataRowView).Row
+            Return TryCast(o, DataRow)
+        End Function
+        Public Function GetFocusedRow() As Object
+            Return GetRow(FocusedRowHandle)
+        End Function
+        Public Function GetFocusedDataRow() As DataRow
+            Return GetDataRow(FocusedRowHandle)
+        End Function
+        Public Function GetDataSourceRowIndex(ByVal iRowHandle As Integer) As Integer
+            iRowHandle = ResolveHandle(iRowHandle)
+            Return If(iRowHandle >= 0 AndAlso iRowHandle < RowCount, iRowHandle, GridControl.InvalidRowHandle)
+        End Function
+        Public Function GetRowHandle(ByVal iDataSourceIndex As Integer) As Integer
+            Return If(iDataSourceIndex >= 0 AndAlso iDataSourceIndex < RowCount, iDataSourceIndex, GridControl.InvalidRowHandle)
+        End Function
+        Public Function GetVisibleIndex(ByVal iRowHandle As Integer) As Integer
+            Return ResolveHandle(iRowHandle)
+        End Function
+        Public Function GetVisibleRowHandle(ByVal iVisibleIndex As Integer) As Integer
+            Return GetRowHandle(iVisibleIndex)
+        End Function
+
+        Friend Function GetColumnType(ByVal col As GridColumn) As Type
+            Dim lst = GetList()
+            If TypeOf lst Is DataView Then
+                Dim t = CType(lst, DataView).Table
+                If t.Columns.Contains(col.FieldName) Then Return t.Columns(col.FieldName).DataType
+            ElseIf TypeOf lst Is ITypedList Then
+                Dim pd = CType(lst, ITypedList).GetItemProperties(Nothing).Find(col.FieldName, True)
+                If pd IsNot Nothing Then Return pd.PropertyType
+            ElseIf lst IsNot Nothing AndAlso lst.Count > 0 AndAlso lst(0) IsNot Nothing Then
+                Dim pd = TypeDescriptor.GetProperties(lst(0)).Find(col.FieldName, True)
+                If pd IsNot Nothing Then Return pd.PropertyType
+            End If
+            Return GetType(Object)
+        End Function
+
+        Private Function FieldExists(ByVal oRow As Object, ByVal sField As String) As Boolean
+            If TypeOf oRow Is DataRowView Then Return CType(oRow, DataRowView).Row.Table.Columns.Contains(sField)
+            If TypeOf oRow Is DataRow Then Return CType(oRow, DataRow).Table.Columns.Contains(sField)
+            Return oRow IsNot Nothing AndAlso TypeDescriptor.GetProperties(oRow).Find(sField, True) IsNot Nothing
+        End Function
+
+        Public Function GetRowCellValue(ByVal iRowHandle As Integer, ByVal sFieldName As String) As Object
+            Dim oRow = GetRow(iRowHandle)
+            If oRow Is Nothing OrElse String.IsNullOrEmpty(sFieldName) Then Return Nothing
+            If TypeOf oRow Is DataRowView Then
+                Dim drv = CType(oRow, DataRowView)
+                If drv.Row.Table.Columns.Contains(sFieldName) Then Return drv(sFieldName)
+                Return GetUnboundValue(ResolveHandle(iRowHandle), sFieldName)
+            End If
+            Dim pd = TypeDescriptor.GetProperties(oRow).Find(sFieldName, True)
+            If pd IsNot Nothing Then Return pd.GetValue(oRow)
+            Return GetUnboundValue(ResolveHandle(iRowHandle), sFieldName)
+        End Function
+        Public Function GetRowCellValue(ByVal iRowHandle As Integer, ByVal oColumn As GridColumn) As Object
+            If oColumn Is Nothing Then Return Nothing
+            Return GetRowCellValue(iRowHandle, oColumn.FieldName)
+        End Function
+        Public Function GetFocusedRowCellValue(ByVal sFieldName As String) As Object
+            Return GetRowCellValue(FocusedRowHandle, sFieldName)
+        End Function
+        Public Function GetFocusedRowCellValue(ByVal oColumn As GridColumn) As Object
+            Return GetRowCellValue(FocusedRowHandle, oColumn)
+        End Function
+        Public Function GetRowCellDisplayText(ByVal iRowHandle As Integer, ByVal oColumn As GridColumn) As String
+            If oColumn Is Nothing Then Return ""
+            Return DisplayText(iRowHandle, oColumn, GetRowCellValue(iRowHandle, oColumn))
+        End Function
+        Public Function GetRowCellDisplayText(ByVal iRowHandle As Integer, ByVal sFieldName As String) As String
+            Dim c = _columns.ColumnByFieldName(sFieldName)
+            If c Is Nothing Then Return Convert.ToString(GetRowCellValue(iRowHandle, sFieldName))
+            Return GetRowCellDisplayText(iRowHandle, c)
+        End Function
+        Public Function GetFocusedRowCellDisplayText(ByVal oColumn As GridColumn) As String
+            Return GetRowCellDisplayText(FocusedRowHandle, oColumn)
+        End Function
+        Public Function GetFocusedRowCellDisplayText(ByVal sFieldName As String) As String
+            Return GetRowCellDisplayText(FocusedRowHandle, sFieldName)
+        End Function
+        Public ReadOnly Property FocusedValue As Object
+            Get
+                Return If(_focusedColumn Is Nothing, Nothing, GetFocusedRowCellValue(_focusedColumn))
+            End Get
+        End Property
+        Public Property EditingValue As Object
+            Get
+                Dim g = InnerGrid
+                If g IsNot Nothing AndAlso g.IsCurrentCellInEditMode AndAlso g.EditingControl IsNot Nothing Then Return g.EditingControl.Text
+                Return FocusedValue
+            End Get
+            Set(value As Object)
+                Dim g = InnerGrid
+                If g IsNot Nothing AndAlso g.IsCurrentCellInEditMode AndAlso g.EditingControl IsNot Nothing Then g.EditingControl.Text = Convert.ToString(value)
+            End Set
+        End Property
+
+        Friend Function DisplayText(ByVal iRowHandle As Integer, ByVal oColumn As GridColumn, ByVal oValue As Object) As String
+            Dim s As String
+            If oColumn.ColumnEdit IsNot Nothing AndAlso TypeOf oColumn.ColumnEdit Is RepositoryItemLookUpEditBase Then
+                s = Convert.ToString(CType(oColumn.ColumnEdit, RepositoryItemLookUpEditBase).GetDisplayValueByKeyValue(oValue))
+            Else
+                s = oColumn.DisplayFormat.GetDisplayText(oValue)
+            End If
+            Dim e As New CustomColumnDisplayTextEventArgs(GetDataSourceRowIndex(iRowHandle), oColumn, oValue, s)
+            RaiseEvent CustomColumnDisplayText(Me, e)
+            Return e.DisplayText
+        End Function
+
+        Private ReadOnly _unbound As New Dictionary(Of Object, Dictionary(Of String, Object))
+        Private Function GetUnboundValue(ByVal iRow As Integer, ByVal sField As String) As Object
+            Dim oRow = GetRow(iRow)
+            If oRow Is Nothing Then Return Nothing
+            Dim d As Dictionary(Of String, Object) = Nothing
+            If _unbound.TryGetValue(RowKey(oRow), d) AndAlso d.ContainsKey(sField.ToLowerInvariant()) Then Return d(sField.ToLowerInvariant())
+            Return Nothing
+        End Function
+        Private Shared Function RowKey(ByVal oRow As Object) As Object
+            If TypeOf oRow Is DataRowView Then Return CType(oRow, DataRowView).Row
+            Return oRow
+        End Function
+
+        ''' <summary>Writes a value into the row (the data row, the object's property, or an unbound column) and raises CellValueChanged.</summary>
+        Public Sub SetRowCellValue(ByVal iRowHandle As Integer, ByVal sFieldName As String, ByVal oValue As Object)
+            Dim oRow = GetRow(iRowHandle)
+            If oRow Is Nothing OrElse String.IsNullOrEmpty(sFieldName) Then Exit Sub
+            If TypeOf oRow Is DataRowView AndAlso CType(oRow, DataRowView).Row.Table.Columns.Contains(sFieldName) Then
+                Dim drv = CType(oRow, DataRowView)
+                drv.Row(sFieldName) = If(oValue, DBNull.Value)
+            ElseIf Not TypeOf oRow Is DataRowView AndAlso TypeDescriptor.GetProperties(oRow).Find(sFieldName, True) IsNot Nothing Then
+                Dim pd = TypeDescriptor.GetProperties(oRow).Find(sFieldName, True)
+                If oValue IsNot Nothing AndAlso Not pd.PropertyType.IsInstanceOfType(oValue) AndAlso Not IsDBNull(oValue) Then
+                    Dim t = If(Nullable.GetUnderlyingType(pd.PropertyType), pd.PropertyType)
+                    oValue = If(t.IsEnum, [Enum].ToObject(t, oValue), Convert.ChangeType(oValue, t))
+                End If
+                pd.SetValue(oRow, If(IsDBNull(oValue), Nothing, oValue))
+            Else
+                Dim k = RowKey(oRow)
+                If Not _unbound.ContainsKey(k) Then _unbound(k) = New Dictionary(Of String, Object)
+                _unbound(k)(sFieldName.ToLowerInvariant()) = oValue
+            End If
+            InvalidateRow(iRowHandle)
+            RaiseEvent CellValueChanged(Me, New CellValueChangedEventArgs(ResolveHandle(iRowHandle), If(_columns.ColumnByFieldName(sFieldName), New GridColumn With {.FieldName = sFieldName}), oValue))
+        End Sub
+        Public Sub SetRowCellValue(ByVal iRowHandle As Integer, ByVal oColumn As GridColumn, ByVal oValue As Object)
+            If oColumn Is Nothing Then Exit Sub
+            SetRowCellValue(iRowHandle, oColumn.FieldName, oValue)
+        End Sub
+        Public Sub SetFocusedRowCellValue(ByVal sFieldName As String, ByVal oValue As Object)
+            SetRowCellValue(FocusedRowHandle, sFieldName, oValue)
+        End Sub
+        Public Sub SetFocusedRowCellValue(ByVal oColumn As GridColumn, ByVal oValue As Object)
+            SetRowCellValue(FocusedRowHandle, oColumn, oValue)
+        End Sub
+        Public Sub SetFocusedValue(ByVal oValue As Object)
+            If _focusedColumn IsNot Nothing Then SetFocusedRowCellValue(_focusedColumn, oValue)
+        End Sub
+
+        ''' <summary>Appends a row to the data source, focuses it and raises InitNewRow.</summary>
+        Public Overridable Sub AddNewRow()
+            Dim lst = GetList()
+            If lst Is Nothing Then Exit Sub
+            Dim iNew As Integer
+            If TypeOf lst Is DataView Then
+                Dim dv = CType(lst, DataView)
+                Dim dr = dv.Table.NewRow()
+                For Each c As DataColumn In dv.Table.Columns
+                    If Not c.AllowDBNull AndAlso dr.IsNull(c) AndAlso Not c.AutoIncrement Then
+                        If c.DataType Is GetType(String) Then
+                            dr(c) = ""
+                        ElseIf c.DataType Is GetType(Boolean) Then
+                            dr(c) = False
+                        ElseIf c.DataType Is GetType(DateTime) Then
+                            dr(c) = DateTime.Today
+                        ElseIf c.DataType.IsValueType Then
+                            dr(c) = Activator.CreateInstance(c.DataType)
+                        End If
+                    End If
+                Next
+                dv.Table.Rows.Add(dr)
+                iNew = -1
+                For i = 0 To dv.Count - 1
+                    If dv(i).Row Is dr Then iNew = i : Exit For
+                Next
+            ElseIf TypeOf lst Is IBindingList AndAlso CType(lst, IBindingList).AllowNew Then
+                CType(lst, IBindingList).AddNew()
+                If TypeOf lst Is ICancelAddNew Then CType(lst, ICancelAddNew).EndNew(lst.Count - 1)
+                iNew = lst.Count - 1
+            Else
+                Dim tItem = lst.GetType().GetGenericArguments().FirstOrDefault()
+                If tItem Is Nothing OrElse lst.IsFixedSize Then Exit Sub
+                lst.Add(Activator.CreateInstance(tItem))
+                iNew = lst.Count - 1
+                GridControl.RefreshDataSource()
+            End If
+            _lastAddedRow = iNew
+            RefreshData()
+            FocusedRowHandle = iNew
+            RaiseEvent InitNewRow(Me, New InitNewRowEventArgs(iNew))
+        End Sub
+
+        ''' <summary>Takes the row out of the data source.</summary>
+        Public Overridable Sub DeleteRow(ByVal iRowHandle As Integer)
+            Dim lst = GetList()
+            iRowHandle = ResolveHandle(iRowHandle)
+            If lst Is Nothing OrElse iRowHandle < 0 OrElse iRowHandle >= lst.Count Then Exit Sub
+            Dim iFocused = _focusedRow
+            If TypeOf lst Is DataView Then
+                CType(lst, DataView).Delete(iRowHandle)
+            Else
+                lst.RemoveAt(iRowHandle)
+                If Not TypeOf lst Is IBindingList Then GridControl.RefreshDataSource()
+            End If
+            RaiseEvent RowDeleted(Me, EventArgs.Empty)
+            RefreshData()
+            SetFocusedRowInternal(Math.Min(iFocused, RowCount - 1))
+        End Sub
+        Public Sub DeleteSelectedRows()
+            For Each h In GetSelectedRows().OrderByDescending(Function(x) x)
+                DeleteRow(h)
+            Next
+        End Sub
+
+        Public Function UpdateCurrentRow() As Boolean
+            CloseEditor()
+            Dim o = GetRow(FocusedRowHandle)
+            If TypeOf o Is DataRowView Then CType(o, DataRowView).EndEdit()
+            RaiseEvent RowUpdated(Me, EventArgs.Empty)
+            Return True
+        End Function
+        Public Sub CancelUpdateCurrentRow()
+            Dim g = InnerGrid
+            If g IsNot Nothing Then g.CancelEdit()
+        End Sub
+#End Region
+
+#Region "focus and selection"
+        Public Property FocusedRowHandle As Integer
+            Get
+                Return If(_focusedRow >= 0 AndAlso _focusedRow >= RowCount, If(RowCount > 0, RowCount - 1, GridControl.InvalidRowHandle), _focusedRow)
+            End Get
+            Set(value As Integer)
+                value = ResolveHandle(value)
+                If value >= RowCount Then value = RowCount - 1
+                If value < 0 Then value = If(RowCount > 0 AndAlso value <> GridControl.InvalidRowHandle, 0, GridControl.InvalidRowHandle)
+                SetFocusedRowInternal(value)
+                MoveGridCurrent()
+            End Set
+        End Property
+
+        Private Sub SetFocusedRowInternal(ByVal iNew As Integer)
+            If iNew < 0 Then iNew = GridControl.InvalidRowHandle
+            If iNew = _focusedRow Then Exit Sub
+            Dim iPrev = _focusedRow
+            _focusedRow = iNew
+            RaiseEvent FocusedRowChanged(Me, New FocusedRowChangedEventArgs(iPrev, iNew))
+        End Sub
+
+        Public Property FocusedColumn As GridColumn
+            Get
+                Return _focusedColumn
+            End Get
+            Set(value As GridColumn)
+                SetFocusedColumnInternal(value)
+                MoveGridCurrent()
+            End Set
+        End Property
+
+        Private Sub SetFocusedColumnInternal(ByVal col As GridColumn)
+            If col Is _focusedColumn Then Exit Sub
+            Dim prev = _focusedColumn
+            _focusedColumn = col
+            RaiseEvent FocusedColumnChanged(Me, New FocusedColumnChangedEventArgs(prev, col))
+        End Sub
+
+        Private Sub MoveGridCurrent()
+            Dim g = InnerGrid
+            If g Is Nothing OrElse _syncing > 0 Then Exit Sub
+            If _focusedRow < 0 OrElse _focusedRow >= g.Rows.Count Then Exit Sub
+            Dim iCol = -1
+            If _focusedColumn IsNot Nothing Then iCol = IndexOfGridColumn(_focusedColumn)
+            If iCol < 0 AndAlso g.CurrentCell IsNot Nothing Then iCol = g.CurrentCell.ColumnIndex
+            If iCol < 0 Then iCol = g.Columns.Cast(Of DataGridViewColumn).Where(Function(c) c.Visible).Select(Function(c) c.Index).DefaultIfEmpty(-1).First()
+            If iCol < 0 Then Exit Sub
+            _syncing += 1
+            Try
+                g.CurrentCell = g.Rows(_focusedRow).Cells(iCol)
+            Catch
+            Finally
+                _syncing -= 1
+            End Try
+        End Sub
+
+        Private Function IndexOfGridColumn(ByVal col As GridColumn) As Integer
+            Dim g = InnerGrid
+            If g Is Nothing Then Return -1
+            For Each c As DataGridViewColumn In g.Columns
+                If c.Tag Is col Then Return c.Index
+            Next
+            Return -1
+        End Function
+
+        Friend Function ColumnOfGridColumn(ByVal iIndex As Integer) As GridColumn
+            Dim g = InnerGrid
+            If g Is Nothing OrElse iIndex < 0 OrElse iIndex >= g.Columns.Count Then Return Nothing
+            Return TryCast(g.Columns(iIndex).Tag, GridColumn)
+        End Function
+
+        Public Sub MoveFirst()
+            FocusedRowHandle = 0
+        End Sub
+        Public Sub MoveLast()
+            FocusedRowHandle = RowCount - 1
+        End Sub
+        Public Sub MoveNext()
+            If _focusedRow < RowCount - 1 Then FocusedRowHandle = _focusedRow + 1
+        End Sub
+        Public Sub MovePrev()
+            If _focusedRow > 0 Then FocusedRowHandle = _focusedRow - 1
+        End Sub
+        Public Sub MoveBy(ByVal iDelta As Integer)
+            FocusedRowHandle = Math.Max(0, Math.Min(RowCount - 1, _focusedRow + iDelta))
+        End Sub
+        Public Property TopRowIndex As Integer
+            Get
+                Dim g = InnerGrid
+                Return If(g Is Nothing OrElse g.Rows.Count = 0, 0, g.FirstDisplayedScrollingRowIndex)
+            End Get
+            Set(value As Integer)
+                Dim g = InnerGrid
+                If g IsNot Nothing AndAlso value >= 0 AndAlso value < g.Rows.Count Then
+                    Try
+                        g.FirstDisplayedScrollingRowIndex = value
+                    Catch
+                    End Try
+                End If
+            End Set
+        End Property
+        Public Sub MakeRowVisible(ByVal iRowHandle As Integer)
+            TopRowIndex = iRowHandle
+        End Sub
+
+        Public Function GetSelectedRows() As Integer()
+            Dim g = InnerGrid
+            If g Is Nothing Then Return If(_focusedRow >= 0, New Integer() {_focusedRow}, New Integer() {})
+            Dim rows = g.SelectedRows.Cast(Of DataGridViewRow).Select(Function(r) r.Index).ToList()
+            If rows.Count = 0 Then rows = g.SelectedCells.Cast(Of DataGridViewCell).Select(Function(c) c.RowIndex).Distinct().ToList()
+            If rows.Count = 0 AndAlso _focusedRow >= 0 Then rows.Add(_focusedRow)
+            rows.Sort()
+            Return rows.ToArray()
+        End Function
+        Public ReadOnly Property SelectedRowsCount As Integer
+            Get
+                Return GetSelectedRows().Length
+            End Get
+        End Property
+        Public Sub SelectRow(ByVal iRowHandle As Integer)
+            Dim g = InnerGrid
+            If g IsNot Nothing AndAlso iRowHandle >= 0 AndAlso iRowHandle < g.Rows.Count Then g.Rows(iRowHandle).Selected = True
+        End Sub
+        Public Sub UnselectRow(ByVal iRowHandle As Integer)
+            Dim g = InnerGrid
+            If g IsNot Nothing AndAlso iRowHandle >= 0 AndAlso iRowHandle < g.Rows.Count Then g.Rows(iRowHandle).Selected = False
+        End Sub
+        Public Sub ClearSelection()
+            Dim g = InnerGrid
+            If g IsNot Nothing Then g.ClearSelection()
+        End Sub
+        Public Sub SelectAll()
+            Dim g = InnerGrid
+            If g IsNot Nothing Then g.SelectAll()
+        End Sub
+        Public Function IsRowSelected(ByVal iRowHandle As Integer) As Boolean
+            Return GetSelectedRows().Contains(iRowHandle)
+        End Function
+#End Region
+
+#Region "editor"
+        Public ReadOnly Property ActiveEditor As Control
+            Get
+                Dim g = InnerGrid
+                Return If(g Is Nothing, Nothing, g.EditingControl)
+            End Get
+        End Property
+        Public ReadOnly Property IsEditing As Boolean
+            Get
+                Dim g = InnerGrid
+                Return g IsNot Nothing AndAlso g.IsCurrentCellInEditMode
+            End Get
+        End Property
+        Public Sub ShowEditor()
+            Dim g = InnerGrid
+            If g IsNot Nothing AndAlso g.CurrentCell IsNot Nothing Then g.BeginEdit(True)
+        End Sub
+        Public Sub CloseEditor()
+            Dim g = InnerGrid
+            If g IsNot Nothing AndAlso g.IsCurrentCellInEditMode Then
+                g.CommitEdit(DataGridViewDataErrorContexts.Commit)
+                g.EndEdit()
+            End If
+        End Sub
+        Public Function PostEditor() As Boolean
+            Dim g = InnerGrid
+            If g IsNot Nothing AndAlso g.IsCurrentCellDirty Then Return g.CommitEdit(DataGridViewDataErrorContexts.Commit)
+            Return True
+        End Function
+        Public Sub HideEditor()
+            Dim g = InnerGrid
+            If g IsNot Nothing AndAlso g.IsCurrentCellInEditMode Then g.CancelEdit() : g.EndEdit()
+        End Sub
+#End Region
+
+#Region "columns on the DataGridView"
+        Public Overrides Sub BeginUpdate()
+            _update += 1
+        End Sub
+        Public Overrides Sub EndUpdate()
+            _update = Math.Max(0, _update - 1)
+            If _update = 0 AndAlso _pendingColumns Then ColumnsChanged()
+        End Sub
+        Public Overrides Sub LayoutChanged()
+            ColumnsChanged()
+        End Sub
+
+        Friend Sub ColumnsChanged()
+            If _update > 0 Then _pendingColumns = True : Exit Sub
+            _pendingColumns = False
+            BuildGridColumns()
+        End Sub
+
+        Protected Overridable Sub ApplyViewOptions(ByVal g As DataGridView)
+            g.MultiSelect = _optionsSelection.MultiSelect
+        End Sub
+
+        Friend Overrides Sub Attach(grid As GridControl)
+            MyBase.Attach(grid)
+            Dim g = grid.Grid
+            AddHandler g.CurrentCellChanged, AddressOf Grid_CurrentCellChanged
+            AddHandler g.CellValueChanged, AddressOf Grid_CellValueChanged
+            AddHandler g.CurrentCellDirtyStateChanged, AddressOf Grid_DirtyStateChanged
+            AddHandler g.CellBeginEdit, AddressOf Grid_CellBeginEdit
+            AddHandler g.EditingControlShowing, AddressOf Grid_EditingControlShowing
+            AddHandler g.CellEndEdit, AddressOf Grid_CellEndEdit
+            AddHandler g.CellValidating, AddressOf Grid_CellValidating
+            AddHandler g.RowValidating, AddressOf Grid_RowValidating
+            AddHandler g.CellFormatting, AddressOf Grid_CellFormatting
+            AddHandler g.SelectionChanged, AddressOf Grid_SelectionChanged
+            AddHandler g.Sorted, AddressOf Grid_Sorted
+            AddHandler g.DataBindingComplete, AddressOf Grid_DataBindingComplete
+            AddHandler g.CellParsing, AddressOf Grid_CellParsing
+            BuildGridColumns()
+        End Sub
+
+        Friend Overrides Sub Detach()
+            If GridControl IsNot Nothing Then
+                Dim g = GridControl.Grid
+                RemoveHandler g.CurrentCellChanged, AddressOf Grid_CurrentCellChanged
+                RemoveHandler g.CellValueChanged, AddressOf Grid_CellValueChanged
+                RemoveHandler g.CurrentCellDirtyStateChanged, AddressOf Grid_DirtyStateChanged
+                RemoveHandler g.CellBeginEdit, AddressOf Grid_CellBeginEdit
+                RemoveHandler g.EditingControlShowing, AddressOf Grid_EditingControlShowing
+                RemoveHandler g.CellEndEdit, AddressOf Grid_CellEndEdit
+                RemoveHandler g.CellValidating, AddressOf Grid_CellValidating
+                RemoveHandler g.RowValidating, AddressOf Grid_RowValidating
+                RemoveHandler g.CellFormatting, AddressOf Grid_CellFormatting
+                RemoveHandler g.SelectionChanged, AddressOf Grid_SelectionChanged
+                RemoveHandler g.Sorted, AddressOf Grid_Sorted
+                RemoveHandler g.DataBindingComplete, AddressOf Grid_DataBindingComplete
+                RemoveHandler g.CellParsing, AddressOf Grid_CellParsing
+            End If
+            MyBase.Detach()
+        End Sub
+
+        Friend Overrides Sub OnDataSourceChanged()
+            HookList()
+            _expressionCache.Clear()
+            _unbound.Clear()
+            If _columns.Count = 0 AndAlso _optionsBehavior.AutoPopulateColumns Then
+                PopulateColumns()
+            Else
+                BuildGridColumns()
+            End If
+            ApplySortInfo()
+            _focusedRow = GridControl.InvalidRowHandle
+            SetFocusedRowInternal(If(RowCount > 0, 0, GridControl.InvalidRowHandle))
+            If _focusedColumn Is Nothing Then SetFocusedColumnInternal(VisibleColumns.FirstOrDefault())
+            MoveGridCurrent()
+            MyBase.OnDataSourceChanged()
+        End Sub
+
+        Private Sub HookList()
+            If _hookedList IsNot Nothing Then RemoveHandler _hookedList.ListChanged, AddressOf List_Changed
+            _hookedList = TryCast(GetList(), IBindingList)
+            If _hookedList IsNot Nothing Then AddHandler _hookedList.ListChanged, AddressOf List_Changed
+        End Sub
+
+        Private Sub List_Changed(sender As Object, e As ListChangedEventArgs)
+            _expressionCache.Clear()
+            If e.ListChangedType = ListChangedType.Reset OrElse e.ListChangedType = ListChangedType.ItemDeleted OrElse e.ListChangedType = ListChangedType.ItemAdded Then
+                If _focusedRow >= RowCount Then SetFocusedRowInternal(RowCount - 1)
+                If _focusedRow < 0 AndAlso RowCount > 0 Then SetFocusedRowInternal(0)
+            End If
+        End Sub
+
+        ''' <summary>Makes a visible column for each field of the data source.</summary>
+        Public Sub PopulateColumns()
+            BeginUpdate()
+            _columns.Clear()
+            Dim lst = GetList()
+            Dim props As PropertyDescriptorCollection = Nothing
+            If TypeOf lst Is ITypedList Then
+                props = CType(lst, ITypedList).GetItemProperties(Nothing)
+            ElseIf lst IsNot Nothing AndAlso lst.Count > 0 AndAlso lst(0) IsNot Nothing Then
+                props = TypeDescriptor.GetProperties(lst(0))
+            ElseIf lst IsNot Nothing AndAlso lst.GetType().IsGenericType Then
+                props = TypeDescriptor.GetProperties(lst.GetType().GetGenericArguments()(0))
+            End If
+            If props IsNot Nothing Then
+                For Each pd As PropertyDescriptor In props
+                    If pd.PropertyType.IsGenericType AndAlso GetType(IEnumerable).IsAssignableFrom(pd.PropertyType) Then Continue For
+                    If GetType(IList).IsAssignableFrom(pd.PropertyType) Then Continue For
+                    _columns.AddVisible(pd.Name, pd.DisplayName)
+                Next
+            End If
+            EndUpdate()
+        End Sub
+        Public Sub PopulateColumns(ByVal oDataSource As Object)
+            PopulateColumns()
+        End Sub
+
+        Private Sub BuildGridColumns()
+            Dim g = InnerGrid
+            If g Is Nothing Then Exit Sub
+            _syncing += 1
+            Try
+                Dim lst = GetList()
+                Dim bEditable = _optionsBehavior.Editable AndAlso Not _optionsBehavior.ReadOnly
+                g.SuspendLayout()
+                g.Columns.Clear()
+                For Each col In VisibleColumns
+                    Dim t = GetColumnType(col)
+                    Dim dgc As DataGridViewColumn
+                    If TypeOf col.ColumnEdit Is RepositoryItemCheckEdit OrElse (col.ColumnEdit Is Nothing AndAlso t Is GetType(Boolean)) Then
+                        Dim chk = New DataGridViewCheckBoxColumn
+                        If TypeOf col.ColumnEdit Is RepositoryItemCheckEdit Then
+                            Dim ri = CType(col.ColumnEdit, RepositoryItemCheckEdit)
+                            If Not TypeOf ri.ValueChecked Is Boolean Then chk.TrueValue = ri.ValueChecked : chk.FalseValue = ri.ValueUnchecked
+                            chk.ThreeState = ri.AllowGrayed
+                        End If
+                        dgc = chk
+                    ElseIf TypeOf col.ColumnEdit Is RepositoryItemComboBox AndAlso CType(col.ColumnEdit, RepositoryItemComboBox).Items.All(Function(o) TypeOf o Is String) Then
+                        Dim cbo As New DataGridViewComboBoxColumn With {.DisplayStyle = DataGridViewComboBoxDisplayStyle.ComboBox, .FlatStyle = FlatStyle.Flat}
+                        For Each o In CType(col.ColumnEdit, RepositoryItemComboBox).Items
+                            cbo.Items.Add(o)
+                        Next
+                        dgc = cbo
+                    ElseIf TypeOf col.ColumnEdit Is RepositoryItemLookUpEditBase Then
+                        Dim ri = CType(col.ColumnEdit, RepositoryItemLookUpEditBase)
+                        Dim cbo As New DataGridViewComboBoxColumn With {.DisplayStyle = DataGridViewComboBoxDisplayStyle.ComboBox, .FlatStyle = FlatStyle.Flat}
+                        Try
+                            cbo.DataSource = ri.GetRows()
+                            cbo.DisplayMember = ri.DisplayMember
+                            cbo.ValueMember = ri.ValueMember
+                        Catch
+                        End Try
+                        dgc = cbo
+                    Else
+                        dgc = New DataGridViewTextBoxColumn
+                    End If
+                    dgc.Tag = col
+                    dgc.Name = If(col.Name <> "", col.Name, "col" & col.FieldName)
+                    dgc.HeaderText = col.GetCaption
+                    dgc.Width = Math.Max(col.MinWidth, col.Width)
+                    dgc.FillWeight = Math.Max(1, col.Width)
+                    dgc.SortMode = DataGridViewColumnSortMode.Automatic
+                    If lst IsNot Nothing AndAlso HasField(lst, col.FieldName) Then dgc.DataPropertyName = col.FieldName
+                    dgc.ReadOnly = Not bEditable OrElse col.ReadOnly OrElse Not col.OptionsColumn.AllowFocus
+                    If col.DisplayFormat.FormatString <> "" AndAlso Not col.DisplayFormat.FormatString.Contains("{") Then dgc.DefaultCellStyle.Format = col.DisplayFormat.FormatString
+                    If col.AppearanceCell.Options.UseTextOptions Then dgc.DefaultCellStyle.Alignment = CType(CInt(col.AppearanceCell.TextOptions.ToContentAlignment(ContentAlignment.MiddleLeft)), DataGridViewContentAlignment)
+                    If col.AppearanceCell.Options.UseBackColor Then dgc.DefaultCellStyle.BackColor = col.AppearanceCell.BackColor
+                    If col.AppearanceCell.Options.UseForeColor Then dgc.DefaultCellStyle.ForeColor = col.AppearanceCell.ForeColor
+                    If col.AppearanceCell.Options.UseFont Then dgc.DefaultCellStyle.Font = col.AppearanceCell.Font
+                    If col.AppearanceHeader.Options.UseTextOptions Then dgc.HeaderCell.Style.Alignment = CType(CInt(col.AppearanceHeader.TextOptions.ToContentAlignment(ContentAlignment.MiddleLeft)), DataGridViewContentAlignment)
+                    dgc.Frozen = col.Fixed = FixedStyle.Left
+                    g.Columns.Add(dgc)
+                Next
+                ApplyViewOptions(g)
+                g.ResumeLayout()
+            Finally
+                _syncing -= 1
+            End Try
+            If _focusedColumn IsNot Nothing AndAlso Not _focusedColumn.Visible Then _focusedColumn = Nothing
+            MoveGridCurrent()
+        End Sub
+
+        Private Shared Function HasField(ByVal lst As IList, ByVal sField As String) As Boolean
+            If String.IsNullOrEmpty(sField) Then Return False
+            If TypeOf lst Is DataView Then Return CType(lst, DataView).Table.Columns.Contains(sField)
+            If TypeOf lst Is ITypedList Then Return CType(lst, ITypedList).GetItemProperties(Nothing).Find(sField, True) IsNot Nothing
+            If lst.Count > 0 AndAlso lst(0) IsNot Nothing Then Return TypeDescriptor.GetProperties(lst(0)).Find(sField, True) IsNot Nothing
+            If lst.GetType().IsGenericType Then Return TypeDescriptor.GetProperties(lst.GetType().GetGenericArguments()(0)).Find(sField, True) IsNot Nothing
+            Return False
+        End Function
+
+        Friend Sub BestFitColumn(ByVal col As GridColumn)
+            Dim g = InnerGrid
+            Dim i = IndexOfGridColumn(col)
+            If g IsNot Nothing AndAlso i >= 0 Then g.AutoResizeColumn(i, DataGridViewAutoSizeColumnMode.AllCells)
+        End Sub
+        Public Sub BestFitColumns()
+            Dim g = InnerGrid
+            If g IsNot Nothing Then g.AutoResizeColumns(DataGridViewAutoSizeColumnsMode.AllCells)
+        End Sub
+
+        Friend Sub ApplySort()
+            Dim sorted = _columns.Where(Function(c) c.SortOrder <> DevExpress.Data.ColumnSortOrder.None).ToList()
+            ApplySortTo(sorted.Select(Function(c) New GridColumnSortInfo(c, c.SortOrder)).ToList())
+        End Sub
+        Friend Sub ApplySortInfo()
+            If _sortInfo.Count > 0 Then ApplySortTo(_sortInfo.ToList()) Else ApplySort()
+        End Sub
+        Private Sub ApplySortTo(ByVal items As List(Of GridColumnSortInfo))
+            Dim dv = TryCast(GetList(), DataView)
+            If dv Is Nothing Then Exit Sub
+            Dim parts = items.Where(Function(s) s.Column IsNot Nothing AndAlso dv.Table.Columns.Contains(s.Column.FieldName)).
+                              Select(Function(s) "[" & s.Column.FieldName & "]" & If(s.SortOrder = DevExpress.Data.ColumnSortOrder.Descending, " DESC", " ASC"))
+            Dim sSort = String.Join(", ", parts)
+            If sSort <> "" AndAlso dv.Sort <> sSort Then dv.Sort = sSort
+        End Sub
+        Public Sub ClearSorting()
+            _sortInfo.Clear()
+            Dim dv = TryCast(GetList(), DataView)
+            If dv IsNot Nothing Then dv.Sort = ""
+        End Sub
+        Public Sub BeginSort()
+            BeginUpdate()
+        End Sub
+        Public Sub EndSort()
+            EndUpdate()
+            ApplySortInfo()
+            RaiseEvent EndSorting(Me, EventArgs.Empty)
+        End Sub
+        Public Sub ClearColumnsFilter()
+            ActiveFilterString = ""
+        End Sub
+
+        Public Overrides Sub RefreshData()
+            _expressionCache.Clear()
+            Dim g = InnerGrid
+            If g IsNot Nothing Then
+                Dim cm = TryCast(g.BindingContext?(g.DataSource, g.DataMember), CurrencyManager)
+                If cm IsNot Nothing Then cm.Refresh()
+                g.Invalidate()
+            End If
+            If _focusedRow >= RowCount Then SetFocusedRowInternal(RowCount - 1)
+        End Sub
+        Public Sub RefreshRow(ByVal iRowHandle As Integer)
+            InvalidateRow(iRowHandle)
+        End Sub
+        Public Sub InvalidateRow(ByVal iRowHandle As Integer)
+            Dim g = InnerGrid
+            If g IsNot Nothing AndAlso iRowHandle >= 0 AndAlso iRowHandle < g.Rows.Count Then g.InvalidateRow(iRowHandle)
+        End Sub
+
+        ''' <summary>True when the row meets a filter expression (DataColumn expression syntax).</summary>
+        Friend Function EvaluateExpression(ByVal sExpr As String, ByVal iRow As Integer) As Boolean
+            Dim drv = TryCast(GetRow(iRow), DataRowView)
+            If drv Is Nothing OrElse String.IsNullOrEmpty(sExpr) Then Return False
+            Dim hs As HashSet(Of Object) = Nothing
+            If Not _expressionCache.TryGetValue(sExpr, hs) Then
+                hs = New HashSet(Of Object)
+                Try
+                    Dim dvTest As New DataView(drv.Row.Table, sExpr.Replace("==", "="), "", DataViewRowState.CurrentRows)
+                    For Each r As DataRowView In dvTest
+                        hs.Add(r.Row)
+                    Next
+                Catch
+                End Try
+                _expressionCache(sExpr) = hs
+            End If
+            Return hs.Contains(drv.Row)
+        End Function
+
+        ''' <summary>Writes the rows shown as comma-separated text.</summary>
+        Public Sub ExportToCsv(ByVal sFilePath As String)
+            Dim cols = VisibleColumns
+            Using sw As New IO.StreamWriter(sFilePath, False, Text.Encoding.UTF8)
+                sw.WriteLine(String.Join(",", cols.Select(Function(c) Quote(c.GetCaption))))
+                For i = 0 To RowCount - 1
+                    Dim iRow = i
+                    sw.WriteLine(String.Join(",", cols.Select(Function(c) Quote(GetRowCellDisplayText(iRow, c)))))
+                Next
+            End Using
+        End Sub
+        Public Sub ExportToXlsx(ByVal sFilePath As String)
+            ExportToCsv(sFilePath)
+        End Sub
+        Public Sub ExportToXls(ByVal sFilePath As String)
+            ExportToCsv(sFilePath)
+        End Sub
+        Public Sub ExportToText(ByVal sFilePath As String)
+            ExportToCsv(sFilePath)
+        End Sub
+        Private Shared Function Quote(ByVal s As String) As String
+            s = If(s, "")
+            If s.IndexOfAny(New Char() {","c, """"c, ControlChars.Cr, ControlChars.Lf}) >= 0 Then Return """" & s.Replace("""", """""") & """"
+            Return s
+        End Function
+#End Region
+
+#Region "DataGridView events"
+        Private Sub Grid_DataBindingComplete(sender As Object, e As DataGridViewBindingCompleteEventArgs)
+            If _syncing > 0 Then Exit Sub
+            MoveGridCurrent()
+        End Sub
+
+        Private Sub Grid_CurrentCellChanged(sender As Object, e As EventArgs)
+            If _syncing > 0 Then Exit Sub
+            Dim g = InnerGrid
+            If g Is Nothing OrElse g.CurrentCell Is Nothing Then Exit Sub
+            SetFocusedRowInternal(g.CurrentCell.RowIndex)
+            SetFocusedColumnInternal(ColumnOfGridColumn(g.CurrentCell.ColumnIndex))
+        End Sub
+
+        Private Sub Grid_DirtyStateChanged(sender As Object, e As EventArgs)
+            Dim g = InnerGrid
+            If g IsNot Nothing AndAlso g.IsCurrentCellDirty AndAlso (TypeOf g.CurrentCell Is DataGridViewCheckBoxCell OrElse TypeOf g.CurrentCell Is DataGridViewComboBoxCell) Then
+                g.CommitEdit(DataGridViewDataErrorContexts.Commit)
+            End If
+        End Sub
+
+        Private Sub Grid_CellParsing(sender As Object, e As DataGridViewCellParsingEventArgs)
+            If e.Value Is Nothing OrElse Not TypeOf e.Value Is String Then Exit Sub
+            Dim col = ColumnOfGridColumn(e.ColumnIndex)
+            If col Is Nothing Then Exit Sub
+            If CStr(e.Value) = "" AndAlso e.DesiredType IsNot GetType(String) Then
+                e.Value = DBNull.Value : e.ParsingApplied = True
+            End If
+        End Sub
+
+        Private Sub Grid_CellValueChanged(sender As Object, e As DataGridViewCellEventArgs)
+            If _syncing > 0 OrElse e.RowIndex < 0 Then Exit Sub
+            Dim col = ColumnOfGridColumn(e.ColumnIndex)
+            If col Is Nothing Then Exit Sub
+            _expressionCache.Clear()
+            Dim g = InnerGrid
+            Dim v As Object
+            If g.Columns(e.ColumnIndex).DataPropertyName = "" Then
+                v = g.Rows(e.RowIndex).Cells(e.ColumnIndex).Value
+                Dim oRow = GetRow(e.RowIndex)
+                If oRow IsNot Nothing Then
+                    Dim k = RowKey(oRow)
+                    If Not _unbound.ContainsKey(k) Then _unbound(k) = New Dictionary(Of String, Object)
+                    _unbound(k)(col.FieldName.ToLowerInvariant()) = v
+                End If
+            Else
+                v = GetRowCellValue(e.RowIndex, col)
+            End If
+            col.ColumnEdit?.RaiseEditValueChanged(Me)
+            RaiseEvent CellValueChanged(Me, New CellValueChangedEventArgs(e.RowIndex, col, v))
+        End Sub
+
+        Private Sub Grid_CellBeginEdit(sender As Object, e As DataGridViewCellCancelEventArgs)
+            Dim ce As New CancelEventArgs
+            RaiseEvent ShowingEditor(Me, ce)
+            If ce.Cancel Then e.Cancel = True
+        End Sub
+
+        Private Sub Grid_EditingControlShowing(sender As Object, e As DataGridViewEditingControlShowingEventArgs)
+            Dim col = ColumnOfGridColumn(InnerGrid.CurrentCell.ColumnIndex)
+            Dim tb = TryCast(e.Control, TextBox)
+            If tb IsNot Nothing Then
+                RemoveHandler tb.KeyPress, AddressOf Editor_KeyPress
+                tb.Tag = col
+                AddHandler tb.KeyPress, AddressOf Editor_KeyPress
+                If col IsNot Nothing AndAlso TypeOf col.ColumnEdit Is RepositoryItemTextEdit AndAlso CType(col.ColumnEdit, RepositoryItemTextEdit).MaxLength > 0 Then
+                    tb.MaxLength = CType(col.ColumnEdit, RepositoryItemTextEdit).MaxLength
+                Else
+                    tb.MaxLength = 32767
+                End If
+            End If
+            RaiseEvent ShownEditor(Me, EventArgs.Empty)
+        End Sub
+
+        Private Sub Editor_KeyPress(sender As Object, e As KeyPressEventArgs)
+            Dim col = TryCast(CType(sender, Control).Tag, GridColumn)
+            If col Is Nothing OrElse col.ColumnEdit Is Nothing Then Exit Sub
+            Dim ri = TryCast(col.ColumnEdit, RepositoryItemTextEdit)
+            If ri IsNot Nothing AndAlso Not ri.Mask.AllowsChar(e.KeyChar) Then e.Handled = True
+            col.ColumnEdit.RaiseKeyPress(sender, e)
+        End Sub
+
+        Private Sub Grid_CellEndEdit(sender As Object, e As DataGridViewCellEventArgs)
+            RaiseEvent HiddenEditor(Me, EventArgs.Empty)
+        End Sub
+
+        Private Sub Grid_CellValidating(sender As Object, e As DataGridViewCellValidatingEventArgs)
+            Dim g = InnerGrid
+            If g Is Nothing OrElse Not g.IsCurrentCellInEditMode Then Exit Sub
+            Dim ve As New BaseContainerValidateEditorEventArgs(e.FormattedValue)
+            RaiseEvent ValidatingEditor(Me, ve)
+            If Not ve.Valid Then
+                e.Cancel = True
+                g.Rows(e.RowIndex).ErrorText = ve.ErrorText
+            Else
+                g.Rows(e.RowIndex).ErrorText = ""
+                Dim col = ColumnOfGridColumn(e.ColumnIndex)
+                If col IsNot Nothing AndAlso Not Object.Equals(Convert.ToString(g.Rows(e.RowIndex).Cells(e.ColumnIndex).FormattedValue), Convert.ToString(e.FormattedValue)) Then
+                    RaiseEvent CellValueChanging(Me, New CellValueChangedEventArgs(e.RowIndex, col, e.FormattedValue))
+                End If
+            End If
+        End Sub
+
+        Private Sub Grid_RowValidating(sender As Object, e As DataGridViewCellCancelEventArgs)
+            If _syncing > 0 OrElse e.RowIndex < 0 OrElse e.RowIndex >= RowCount Then Exit Sub
+            Dim ve As New ValidateRowEventArgs(e.RowIndex, GetRow(e.RowIndex))
+            RaiseEvent ValidateRow(Me, ve)
+            If Not ve.Valid Then e.Cancel = True
+        End Sub
+
+        Private Sub Grid_SelectionChanged(sender As Object, e As EventArgs)
+            RaiseEvent SelectionChanged(Me, EventArgs.Empty)
+        End Sub
+
+        Private Sub Grid_Sorted(sender As Object, e As EventArgs)
+            _expressionCache.Clear()
+            Dim g = InnerGrid
+            If g IsNot Nothing AndAlso g.CurrentCell IsNot Nothing Then SetFocusedRowInternal(g.CurrentCell.RowIndex)
+            RaiseEvent EndSorting(Me, EventArgs.Empty)
+        End Sub
+
+        Private Sub Grid_CellFormatting(sender As Object, e As DataGridViewCellFormattingEventArgs)
+            If e.RowIndex < 0 Then Exit Sub
+            Dim col = ColumnOfGridColumn(e.ColumnIndex)
+            If col Is Nothing Then Exit Sub
+            Dim g = InnerGrid
+            If g.Columns(e.ColumnIndex).DataPropertyName = "" AndAlso Not TypeOf g.Columns(e.ColumnIndex) Is DataGridViewCheckBoxColumn Then
+                Dim v = GetRowCellValue(e.RowIndex, col)
+                If v IsNot Nothing Then e.Value = v
+            End If
+            If TypeOf g.Columns(e.ColumnIndex) Is DataGridViewTextBoxColumn Then
+                Dim bCustom = col.DisplayFormat.FormatString.Contains("{") OrElse HasCustomDisplayText
+                If bCustom Then
+                    e.Value = DisplayText(e.RowIndex, col, GetRowCellValue(e.RowIndex, col))
+                    e.FormattingApplied = True
+                End If
+            End If
+            Dim app As New AppearanceObject
+            For Each fc In _formatConditions
+                If (fc.ApplyToRow OrElse fc.Column Is col OrElse fc.Column Is Nothing) AndAlso fc.Matches(Me, e.RowIndex) Then app.Assign(fc.Appearance)
+            Next
+            OnRowCellStyle(e.RowIndex, col, e.Value, app)
+            If app.Options.UseBackColor AndAlso Not app.BackColor.IsEmpty Then e.CellStyle.BackColor = app.BackColor
+            If app.Options.UseForeColor AndAlso Not app.ForeColor.IsEmpty Then e.CellStyle.ForeColor = app.ForeColor
+            If app.Options.UseFont AndAlso app.Font IsNot Nothing Then e.CellStyle.Font = app.Font
+        End Sub
+
+        Private ReadOnly Property HasCustomDisplayText As Boolean
+            Get
+                Return CustomColumnDisplayTextEvent IsNot Nothing
+            End Get
+        End Property
+
+        Protected Overridable Sub OnRowCellStyle(ByVal iRow As Integer, ByVal col As GridColumn, ByVal oValue As Object, ByVal app As AppearanceObject)
+        End Sub
+#End Region
+    End Class
+
+End Namespace
+
+Namespace DevExpress.Utils
+    Public Enum EditorShowMode
+        [Default] = 0
+        MouseDown = 1
+        MouseUp = 2
+        Click = 3
+        MouseDownFocused = 4
+    End Enum
+End Namespace
+
+Namespace DevExpress.XtraGrid.Views.Grid
+
+    Public Enum GridMultiSelectMode
+        RowSelect = 0
+        CellSelect = 1
+        CheckBoxRowSelect = 2
+    End Enum
+
+    Public Enum GroupFooterShowMode
+        Hidden = 0
+        VisibleIfExpanded = 1
+        VisibleAlways = 2
+    End Enum
+
+    Public Enum NewItemRowPosition
+        None = 0
+        Top = 1
+        Bottom = 2
+    End Enum
+
+    Public Enum DrawFocusRectStyle
+        None = 0
+        CellFocus = 1
+        RowFocus = 2
+        RowFullFocus = 3
+    End Enum
+
+    Public Class GridOptionsView
+        Inherits Base.ColumnViewOptionsView
+        Private _indicator As Boolean = True, _headers As Boolean = True, _autoWidth As Boolean = True
+        Public Property ShowGroupPanel As Boolean = True
+        Public Property ShowIndicator As Boolean
+            Get
+                Return _indicator
+            End Get
+            Set(value As Boolean)
+                _indicator = value : Owner?.ColumnsChanged()
+            End Set
+        End Property
+        Public Property ShowColumnHeaders As Boolean
+            Get
+                Return _headers
+            End Get
+            Set(value As Boolean)
+                _headers = value : Owner?.ColumnsChanged()
+            End Set
+        End Property
+        Public Property ColumnAutoWidth As Boolean
+            Get
+                Return _autoWidth
+            End Get
+            Set(value As Boolean)
+                _autoWidth = value : Owner?.ColumnsChanged()
+            End Set
+        End Property
+        Public Property ShowAutoFilterRow As Boolean
+        Public Property ShowFooter As Boolean
+        Public Property ShowGroupedColumns As Boolean
+        Public Property ShowHorizontalLines As DefaultBoolean = DefaultBoolean.Default
+        Public Property ShowVerticalLines As DefaultBoolean = DefaultBoolean.Default
+        Public Property RowAutoHeight As Boolean
+        Public Property EnableAppearanceEvenRow As Boolean
+        Public Property EnableAppearanceOddRow As Boolean
+        Public Property ShowDetailButtons As Boolean = True
+        Public Property ShowGroupExpandCollapseButtons As Boolean = True
+        Public Property NewItemRowPosition As NewItemRowPosition
+        Public Property GroupFooterShowMode As GroupFooterShowMode
+        Public Property ShowPreview As Boolean
+        Public Property AllowCellMerge As Boolean
+        Public Property ShowButtonMode As Integer
+        Public Property BestFitMaxRowCount As Integer = -1
+        Public Property ColumnHeaderAutoHeight As DefaultBoolean
+        Public Property WaitAnimationOptions As Integer
+    End Class
+
+    Public Class GridOptionsCustomization
+        Public Property AllowFilter As Boolean = True
+        Public Property AllowGroup As Boolean = True
+        Public Property AllowQuickHideColumns As Boolean = True
+        Public Property AllowSort As Boolean = True
+        Public Property AllowColumnMoving As Boolean = True
+        Public Property AllowColumnResizing As Boolean = True
+        Public Property AllowRowSizing As Boolean
+        Public Property AllowChangeColumnParent As Boolean
+        Public Property AllowChangeBandParent As Boolean
+        Public Property AllowBandMoving As Boolean = True
+        Public Property AllowBandResizing As Boolean = True
+        Public Property ShowBandsInCustomizationForm As Boolean = True
+    End Class
+
+    Public Class GridOptionsNavigation
+        Public Property EnterMoveNextColumn As Boolean
+        Public Property UseTabKey As Boolean = True
+        Public Property AutoFocusNewRow As Boolean
+        Public Property AutoMoveRowFocus As Boolean = True
+        Public Property UseOfficePageNavigation As Boolean = True
+    End Class
+
+    Public Class GridOptionsMenu
+        Public Property EnableColumnMenu As Boolean = True
+        Public Property EnableFooterMenu As Boolean = True
+        Public Property EnableGroupPanelMenu As Boolean = True
+        Public Property ShowAutoFilterRowItem As Boolean = True
+        Public Property ShowGroupSortSummaryItems As Boolean = True
+    End Class
+
+    Public Class GridOptionsDetail
+        Public Property EnableMasterViewMode As Boolean = True
+        Public Property ShowDetailTabs As Boolean = True
+        Public Property AllowExpandEmptyDetails As Boolean
+        Public Property SmartDetailExpand As Boolean = True
+    End Class
+
+    Public Class GridOptionsPrint
+        Public Property AutoWidth As Boolean = True
+        Public Property PrintHeader As Boolean = True
+        Public Property PrintFooter As Boolean = True
+        Public Property UsePrintStyles As Boolean = True
+        Public Property ExpandAllDetails As Boolean
+        Public Property PrintDetails As Boolean
+    End Class
+
+    Public Class GridViewAppearances
+        Public ReadOnly Property HeaderPanel As New AppearanceObject
+        Public ReadOnly Property Row As New AppearanceObject
+        Public ReadOnly Property EvenRow As New AppearanceObject
+        Public ReadOnly Property OddRow As New AppearanceObject
+        Public ReadOnly Property FocusedRow As New AppearanceObject
+        Public ReadOnly Property FocusedCell As New AppearanceObject
+        Public ReadOnly Property SelectedRow As New AppearanceObject
+        Public ReadOnly Property HideSelectionRow As New AppearanceObject
+        Public ReadOnly Property FooterPanel As New AppearanceObject
+        Public ReadOnly Property GroupPanel As New AppearanceObject
+        Public ReadOnly Property GroupRow As New AppearanceObject
+        Public ReadOnly Property GroupFooter As New AppearanceObject
+        Public ReadOnly Property Empty As New AppearanceObject
+        Public ReadOnly Property Preview As New AppearanceObject
+        Public ReadOnly Property ViewCaption As New AppearanceObject
+        Public ReadOnly Property TopNewRow As New AppearanceObject
+        Public ReadOnly Property HorzLine As New AppearanceObject
+        Public ReadOnly Property VertLine As New AppearanceObject
+        Public ReadOnly Property BandPanel As New AppearanceObject
+    End Class
+
+    Public Class RowStyleEventArgs
+        Inherits EventArgs
+        Public Sub New(ByVal iRowHandle As Integer, ByVal oAppearance As AppearanceObject)
+            RowHandle = iRowHandle : Appearance = oAppearance
+        End Sub
+        Public ReadOnly Property RowHandle As Integer
+        Public ReadOnly Property Appearance As AppearanceObject
+        Public Property HighPriority As Boolean
+        Public ReadOnly Property State As Integer
+    End Class
+    Public Delegate Sub RowStyleEventHandler(ByVal sender As Object, ByVal e As RowStyleEventArgs)
+
+    Public Class RowCellClickEventArgs
+        Inherits MouseEventArgs
+        Public Sub New(ByVal e As MouseEventArgs, ByVal iRowHandle As Integer, ByVal oColumn As GridColumn)
+            MyBase.New(e.Button, e.Clicks, e.X, e.Y, e.Delta)
+            RowHandle = iRowHandle : Column = oColumn
+        End Sub
+        Public ReadOnly Property RowHandle As Integer
+        Public ReadOnly Property Column As GridColumn
+        Public ReadOnly Property CellValue As Object
+        Public Property Handled As Boolean
+    End Class
+    Public Delegate Sub RowCellClickEventHandler(ByVal sender As Object, ByVal e As RowCellClickEventArgs)
+
+    Public Class RowClickEventArgs
+        Inherits MouseEventArgs
+        Public Sub New(ByVal e As MouseEventArgs, ByVal iRowHandle As Integer)
+            MyBase.New(e.Button, e.Clicks, e.X, e.Y, e.Delta)
+            RowHandle = iRowHandle
+        End Sub
+        Public ReadOnly Property RowHandle As Integer
+        Public Property Handled As Boolean
+    End Class
+    Public Delegate Sub RowClickEventHandler(ByVal sender As Object, ByVal e As RowClickEventArgs)
+
+    Public Class PopupMenuShowingEventArgs
+        Inherits EventArgs
+        Public Property Allow As Boolean = True
+        Public Property HitInfo As GridHitInfo
+        Public Property Menu As Object
+        Public Property Point As Point
+    End Class
+    Public Delegate Sub PopupMenuShowingEventHandler(ByVal sender As Object, ByVal e As PopupMenuShowingEventArgs)
+
+    ''' <summary>The table view of a GridControl.</summary>
+    Public Class GridView
+        Inherits Base.ColumnView
+        Private ReadOnly _optionsView As New GridOptionsView
+        Public Event RowStyle As RowStyleEventHandler
+        Public Event RowCellStyle As Base.RowCellStyleEventHandler
+        Public Event RowCellClick As RowCellClickEventHandler
+        Public Event RowClick As RowClickEventHandler
+        Public Event PopupMenuShowing As PopupMenuShowingEventHandler
+
+        Public Sub New()
+            MyBase.New()
+            _optionsView.Owner = Me
+        End Sub
+        Public Sub New(ByVal grid As GridControl)
+            Me.New()
+            GridControl = grid
+        End Sub
+
+        Public ReadOnly Property OptionsView As GridOptionsView
+            Get
+                Return _optionsView
+            End Get
+        End Property
+        Public ReadOnly Property OptionsCustomization As New GridOptionsCustomization
+        Public ReadOnly Property OptionsNavigation As New GridOptionsNavigation
+        Public ReadOnly Property OptionsMenu As New GridOptionsMenu
+        Public ReadOnly Property OptionsDetail As New GridOptionsDetail
+        Public ReadOnly Property OptionsPrint As New GridOptionsPrint
+        Public ReadOnly Property GroupSummary As New GridGroupSummaryItemCollection
+        Public Property ColumnPanelRowHeight As Integer = -1
+        Public Property RowHeight As Integer = -1
+        Public Property IndicatorWidth As Integer = -1
+        Public Property GroupFormat As String = ""
+        Public Property FocusRectStyle As DrawFocusRectStyle
+        Public Property HorzScrollVisibility As Integer
+        Public Property VertScrollVisibility As Integer
+        Public Property ScrollStyle As Integer
+        Public Property LevelIndent As Integer
+        Public Property PreviewFieldName As String = ""
+        Public ReadOnly Property GroupCount As Integer
+            Get
+                Return 0
+            End Get
+        End Property
+
+        Protected Overrides Sub ApplyViewOptions(g As DataGridView)
+            MyBase.ApplyViewOptions(g)
+            g.RowHeadersVisible = _optionsView.ShowIndicator
+            g.ColumnHeadersVisible = _optionsView.ShowColumnHeaders
+            g.AutoSizeColumnsMode = If(_optionsView.ColumnAutoWidth, DataGridViewAutoSizeColumnsMode.Fill, DataGridViewAutoSizeColumnsMode.None)
+            g.AllowUserToOrderColumns = OptionsCustomization.AllowColumnMoving
+            g.AllowUserToResizeColumns = OptionsCustomization.AllowColumnResizing
+            g.SelectionMode = If(OptionsSelection.MultiSelectMode = GridMultiSelectMode.CellSelect OrElse (OptionsBehavior.Editable AndAlso Not OptionsBehavior.ReadOnly), DataGridViewSelectionMode.CellSelect, DataGridViewSelectionMode.FullRowSelect)
+            If Not OptionsCustomization.AllowSort Then
+                For Each c As DataGridViewColumn In g.Columns
+                    c.SortMode = DataGridViewColumnSortMode.NotSortable
+                Next
+            End If
+            If RowHeight > 0 Then g.RowTemplate.Height = RowHeight
+            If Appearance.HeaderPanel.Options.UseForeColor Then
+                g.EnableHeadersVisualStyles = False
+                g.ColumnHeadersDefaultCellStyle.ForeColor = Appearance.HeaderPanel.ForeColor
+            End If
+            If Appearance.HeaderPanel.Options.UseFont Then g.ColumnHeadersDefaultCellStyle.Font = Appearance.HeaderPanel.Font
+            If Appearance.Row.Options.UseFont Then g.DefaultCellStyle.Font = Appearance.Row.Font
+        End Sub
+
+        Friend Overrides Sub Attach(grid As GridControl)
+            MyBase.Attach(grid)
+            AddHandler grid.Grid.CellMouseClick, AddressOf Grid_CellMouseClick
+        End Sub
+        Friend Overrides Sub Detach()
+            If GridControl IsNot Nothing Then RemoveHandler GridControl.Grid.CellMouseClick, AddressOf Grid_CellMouseClick
+            MyBase.Detach()
+        End Sub
+
+        Private Sub Grid_CellMouseClick(sender As Object, e As DataGridViewCellMouseEventArgs)
+            If e.RowIndex < 0 Then Exit Sub
+            Dim g = CType(sender, DataGridView)
+            Dim r = g.GetCellDisplayRectangle(e.ColumnIndex, e.RowIndex, False)
+            Dim me2 As New MouseEventArgs(e.Button, e.Clicks, r.X + e.X, r.Y + e.Y, e.Delta)
+            RaiseEvent RowClick(Me, New RowClickEventArgs(me2, e.RowIndex))
+            If e.ColumnIndex >= 0 Then RaiseEvent RowCellClick(Me, New RowCellClickEventArgs(me2, e.RowIndex, ColumnOfGridColumn(e.ColumnIndex)))
+        End Sub
+
+        Protected Overrides Sub OnRowCellStyle(iRow As Integer, col As GridColumn, oValue As Object, app As AppearanceObject)
+            RaiseEvent RowStyle(Me, New RowStyleEventArgs(iRow, app))
+            RaiseEvent RowCellStyle(Me, New Base.RowCellStyleEventArgs(iRow, col, oValue, app))
+        End Sub
+
+        ''' <summary>What lies under a point of the grid.</summary>
+        Public Function CalcHitInfo(ByVal pt As Point) As GridHitInfo
+            Dim hi As New GridHitInfo
+            Dim g = InnerGrid
+            If g Is Nothing Then Return hi
+            Dim ht = g.HitTest(pt.X, pt.Y)
+            hi.HitPoint = pt
+            Select Case ht.Type
+                Case DataGridViewHitTestType.Cell
+                    hi.RowHandle = ht.RowIndex : hi.Column = ColumnOfGridColumn(ht.ColumnIndex) : hi.HitTest = GridHitTest.RowCell
+                Case DataGridViewHitTestType.RowHeader
+                    hi.RowHandle = ht.RowIndex : hi.HitTest = GridHitTest.RowIndicator
+                Case DataGridViewHitTestType.ColumnHeader
+                    hi.Column = ColumnOfGridColumn(ht.ColumnIndex) : hi.HitTest = GridHitTest.Column
+                Case Else
+                    hi.HitTest = GridHitTest.EmptyRow
+            End Select
+            Return hi
+        End Function
+        Public Function CalcHitInfo(ByVal x As Integer, ByVal y As Integer) As GridHitInfo
+            Return CalcHitInfo(New Point(x, y))
+        End Function
+
+        Public Function GetViewInfo() As GridViewInfo
+            Return New GridViewInfo(Me)
+        End Function
+
+        Public Sub ExpandMasterRow(ByVal iRowHandle As Integer)
+        End Sub
+        Public Sub CollapseMasterRow(ByVal iRowHandle As Integer)
+        End Sub
+        Public Function GetDetailView(ByVal iRowHandle As Integer, ByVal iRelationIndex As Integer) As Base.BaseView
+            Return Nothing
+        End Function
+        Public Sub ExpandAllGroups()
+        End Sub
+        Public Sub CollapseAllGroups()
+        End Sub
+        Public Sub ShowCustomization()
+        End Sub
+        Public Sub ShowFindPanel()
+        End Sub
+    End Class
+
+End Namespace
+
+Namespace DevExpress.XtraGrid.Views.Grid.ViewInfo
+
+    Public Enum GridHitTest
+        None = 0
+        ColumnButton = 1
+        Column = 2
+        ColumnEdge = 3
+        RowIndicator = 4
+        RowCell = 5
+        Row = 6
+        EmptyRow = 7
+        GroupPanel = 8
+        Footer = 9
+    End Enum
+
+    Public Class GridHitInfo
+        Public Property RowHandle As Integer = GridControl.InvalidRowHandle
+        Public Property Column As GridColumn
+        Public Property HitTest As GridHitTest
+        Public Property HitPoint As Point
+        Public ReadOnly Property InRow As Boolean
+            Get
+                Return HitTest = GridHitTest.RowCell OrElse HitTest = GridHitTest.RowIndicator OrElse HitTest = GridHitTest.Row
+            End Get
+        End Property
+        Public ReadOnly Property InRowCell As Boolean
+            Get
+                Return HitTest = GridHitTest.RowCell
+            End Get
+        End Property
+        Public ReadOnly Property InColumn As Boolean
+            Get
+                Return HitTest = GridHitTest.Column
+            End Get
+        End Property
+        Public ReadOnly Property InColumnPanel As Boolean
+            Get
+                Return HitTest = GridHitTest.Column
+            End Get
+        End Property
+        Public ReadOnly Property IsValid As Boolean
+            Get
+                Return HitTest <> GridHitTest.None
+            End Get
+        End Property
+    End Class
+
+    Public Class GridCellInfo
+        Public Sub New(ByVal iRowHandle As Integer, ByVal oColumn As GridColumn, ByVal rBounds As Rectangle)
+            RowHandle = iRowHandle : Column = oColumn : Bounds = rBounds
+        End Sub
+        Public ReadOnly Property RowHandle As Integer
+        Public ReadOnly Property Column As GridColumn
+        Public ReadOnly Property Bounds As Rectangle
+    End Class
+
+    Public Class GridViewInfo
+        Private ReadOnly _view As GridView
+        Public Sub New(ByVal view As GridView)
+            _view = view
+        End Sub
+        Public Function GetGridCellInfo(ByVal iRowHandle As Integer, ByVal oColumn As GridColumn) As GridCellInfo
+            Dim g = _view.InnerGrid
+            Dim r As Rectangle = Rectangle.Empty
+            If g IsNot Nothing Then
+                For Each c As DataGridViewColumn In g.Columns
+                    If c.Tag Is oColumn AndAlso iRowHandle >= 0 AndAlso iRowHandle < g.Rows.Count Then r = g.GetCellDisplayRectangle(c.Index, iRowHandle, False)
+                Next
+            End If
+            Return New GridCellInfo(iRowHandle, oColumn, r)
+        End Function
+        Public Function GetGridCellInfo(ByVal hi As GridHitInfo) As GridCellInfo
+            Return GetGridCellInfo(hi.RowHandle, hi.Column)
+        End Function
+    End Class
+
+End Namespace

@@ -1,0 +1,373 @@
+' Stand-in for SQL Server and the MS Access engine on SQLite (Mono.Data.Sqlite): not a database server.
+' This module holds every rewrite from the project's T-SQL / Access SQL to SQLite, each small and
+' named here, and nothing else: masking of literals, splitting of batches, the rewrites of one
+' statement and the date forms they share.
+Imports System.Globalization
+Imports System.Text
+Imports System.Text.RegularExpressions
+
+Friend Module SqlRewrites
+
+    Private Const LITERAL_MARK As Char = ChrW(1)
+    Private Const IDENT_MARK As Char = ChrW(2)
+    Private Const RX_OPT As RegexOptions = RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant
+
+    ''' <summary>Text stored for every date the stand-in writes (GETDATE, DATEADD, date literals), as Mono.Data.Sqlite stores DateTime parameters; sorts as text.</summary>
+    Friend Const DATE_FORMAT As String = "yyyy-MM-dd HH:mm:ss.FFF"
+
+    Private ReadOnly _sDateFormatsIn As String() = {
+        "yyyy-MM-dd HH:mm:ss.FFFFFFF", "yyyy-MM-dd HH:mm:ss", "yyyy-MM-dd HH:mm", "yyyy-MM-dd",
+        "yyyy-MM-ddTHH:mm:ss.FFFFFFF", "yyyy-MM-ddTHH:mm:ss", "yyyy-MM-ddTHH:mm",
+        "yyyyMMdd HH:mm:ss.FFFFFFF", "yyyyMMdd HH:mm:ss", "yyyyMMdd HH:mm", "yyyyMMdd",
+        "MM/dd/yyyy HH:mm:ss", "MM/dd/yyyy H:mm:ss", "M/d/yyyy H:mm:ss", "M/d/yyyy h:mm:ss tt", "MM/dd/yyyy", "M/d/yyyy",
+        "dd-MMM-yyyy HH:mm:ss", "dd-MMM-yyyy", "dd MMM yyyy HH:mm:ss", "dd MMM yyyy"}
+
+    ''' <summary>SQL text with comments dropped and every literal / quoted name replaced by a mark, so rewrites never touch them.</summary>
+    Friend Class MaskedSql
+        Public Text As String
+        Public ReadOnly Literals As New List(Of String)
+    End Class
+
+#Region "Dates"
+
+    Friend Function ToDate(ByVal oValue As Object, ByRef dtResult As DateTime) As Boolean
+        If oValue Is Nothing OrElse TypeOf oValue Is DBNull Then Return False
+        If TypeOf oValue Is DateTime Then dtResult = CType(oValue, DateTime) : Return True
+        Dim sValue As String = Convert.ToString(oValue, CultureInfo.InvariantCulture).Trim()
+        If DateTime.TryParseExact(sValue, _sDateFormatsIn, CultureInfo.InvariantCulture, DateTimeStyles.AllowWhiteSpaces, dtResult) Then Return True
+        Return DateTime.TryParse(sValue, CultureInfo.InvariantCulture, DateTimeStyles.AllowWhiteSpaces, dtResult)
+    End Function
+
+    ''' <summary>True for text in the stored date form (or yyyy-MM-dd alone).</summary>
+    Friend Function IsDateText(ByVal sValue As String) As Boolean
+        Return Regex.IsMatch(sValue, "^\d{4}-\d{2}-\d{2}( \d{2}:\d{2}:\d{2}(\.\d+)?)?$")
+    End Function
+
+    Friend Function DateText(ByVal dtValue As DateTime) As String
+        Return dtValue.ToString(DATE_FORMAT, CultureInfo.InvariantCulture)
+    End Function
+
+    ''' <summary>
+    ''' Date literal forms SQL Server reads but SQLite sorts apart ('yyyy-MM-ddThh:mm:ss',
+    ''' 'yyyyMMdd hh:mm:ss', 'yyyyMMdd') get the stored form. An 8-digit text that is a valid date
+    ''' counts as a date.
+    ''' </summary>
+    Private Function NormaliseDateLiteral(ByVal sContent As String) As String
+        Dim dtValue As DateTime
+        If Regex.IsMatch(sContent, "^((\d{4}-\d{2}-\d{2}T|\d{8} )\d{1,2}:\d{2}(:\d{2}(\.\d+)?)?|(1[89]|2\d)\d{2}(0[1-9]|1[0-2])(0[1-9]|[12]\d|3[01]))$") AndAlso ToDate(sContent, dtValue) Then
+            Return DateText(dtValue)
+        End If
+        Return sContent
+    End Function
+
+#End Region
+
+#Region "Masking"
+
+    ''' <summary>Drops comments, the N of N'..' and the [dbo]. prefix; replaces '..' literals, Access #date# literals and [..]/".." names by marks.</summary>
+    Friend Function Mask(ByVal sSQL As String) As MaskedSql
+        Dim mskReturn As New MaskedSql
+        Dim sbText As New StringBuilder
+        Dim i As Integer = 0
+
+        Do While i < sSQL.Length
+            Dim c As Char = sSQL(i)
+            If c = "-"c AndAlso i + 1 < sSQL.Length AndAlso sSQL(i + 1) = "-"c Then
+                Do While i < sSQL.Length AndAlso sSQL(i) <> vbLf
+                    i += 1
+                Loop
+            ElseIf c = "/"c AndAlso i + 1 < sSQL.Length AndAlso sSQL(i + 1) = "*"c Then
+                Dim iEnd As Integer = sSQL.IndexOf("*/", i + 2, StringComparison.Ordinal)
+                i = If(iEnd < 0, sSQL.Length, iEnd + 2)
+                sbText.Append(" "c)
+            ElseIf c = "'"c Then
+                Dim sbContent As New StringBuilder
+                i += 1
+                Do While i < sSQL.Length
+                    If sSQL(i) = "'"c Then
+                        If i + 1 < sSQL.Length AndAlso sSQL(i + 1) = "'"c Then
+                            sbContent.Append("'"c) : i += 2 : Continue Do
+                        End If
+                        Exit Do
+                    End If
+                    sbContent.Append(sSQL(i)) : i += 1
+                Loop
+                i += 1
+                ' N'..' (unicode literal): SQLite text is unicode already.
+                If sbText.Length > 0 AndAlso Char.ToUpperInvariant(sbText(sbText.Length - 1)) = "N"c AndAlso
+                   (sbText.Length = 1 OrElse Not IsWordChar(sbText(sbText.Length - 2))) Then sbText.Length -= 1
+                AppendMark(mskReturn, sbText, LITERAL_MARK, "'" & NormaliseDateLiteral(sbContent.ToString()).Replace("'", "''") & "'")
+            ElseIf c = "["c OrElse c = """"c Then
+                Dim cClose As Char = If(c = "["c, "]"c, """"c)
+                Dim iEnd As Integer = sSQL.IndexOf(cClose, i + 1)
+                If iEnd < 0 Then iEnd = sSQL.Length - 1
+                Dim sName As String = sSQL.Substring(i, iEnd - i + 1)
+                i = iEnd + 1
+                ' [dbo]. prefix: one schema only.
+                If sName.Equals("[dbo]", StringComparison.OrdinalIgnoreCase) AndAlso i < sSQL.Length AndAlso sSQL(i) = "."c Then
+                    i += 1
+                Else
+                    AppendMark(mskReturn, sbText, IDENT_MARK, sName)
+                End If
+            ElseIf c = "#"c Then
+                ' Access date literal #12/31/2026 10:00:00#.
+                Dim mtcDate As Match = Regex.Match(sSQL.Substring(i), "^#([^#\r\n]{6,30})#")
+                Dim dtValue As DateTime
+                If mtcDate.Success AndAlso ToDate(mtcDate.Groups(1).Value, dtValue) Then
+                    AppendMark(mskReturn, sbText, LITERAL_MARK, "'" & DateText(dtValue) & "'")
+                    i += mtcDate.Length
+                Else
+                    sbText.Append(c) : i += 1
+                End If
+            Else
+                sbText.Append(c) : i += 1
+            End If
+        Loop
+
+        mskReturn.Text = sbText.ToString()
+        Return mskReturn
+    End Function
+
+    Private Sub AppendMark(ByVal mskSQL As MaskedSql, ByVal sbText As StringBuilder, ByVal cMark As Char, ByVal sOriginal As String)
+        sbText.Append(" "c).Append(cMark).Append(mskSQL.Literals.Count).Append(cMark).Append(" "c)
+        mskSQL.Literals.Add(sOriginal)
+    End Sub
+
+    Friend Function Unmask(ByVal sText As String, ByVal mskSQL As MaskedSql) As String
+        Return Regex.Replace(sText, "[\x01\x02](\d+)[\x01\x02]", Function(m) mskSQL.Literals(CInt(m.Groups(1).Value)))
+    End Function
+
+    Friend Function IsWordChar(ByVal c As Char) As Boolean
+        Return Char.IsLetterOrDigit(c) OrElse c = "_"c OrElse c = "@"c OrElse c = "#"c OrElse c = "$"c
+    End Function
+
+#End Region
+
+#Region "Batches"
+
+    Private ReadOnly _sStatementWords As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
+        "INSERT", "UPDATE", "DELETE", "DECLARE", "IF", "EXEC", "EXECUTE", "CREATE", "DROP", "ALTER",
+        "TRUNCATE", "PRINT", "COMMIT", "ROLLBACK", "WHILE", "RETURN"}
+    Private ReadOnly _sSetOptions As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
+        "NOCOUNT", "ANSI_NULLS", "ANSI_PADDING", "ANSI_WARNINGS", "QUOTED_IDENTIFIER", "IDENTITY_INSERT",
+        "XACT_ABORT", "DATEFORMAT", "TRANSACTION", "ARITHABORT", "CONCAT_NULL_YIELDS_NULL", "LANGUAGE",
+        "LOCK_TIMEOUT", "ROWCOUNT", "DEADLOCK_PRIORITY", "DATEFIRST"}
+
+    ''' <summary>Lines holding only GO end a batch of a script.</summary>
+    Friend Function SplitGo(ByVal sScript As String) As String()
+        Return Regex.Split(sScript, "^\s*GO\s*;?\s*$", RX_OPT Or RegexOptions.Multiline)
+    End Function
+
+    ''' <summary>
+    ''' T-SQL runs several statements without semicolons; SQLite needs them apart. Splits a masked
+    ''' batch before each statement word at paren depth 0 (SELECT only where it cannot continue the
+    ''' statement before it); BEGIN, ELSE and END of a block stand as units of their own.
+    ''' </summary>
+    Friend Function SplitStatements(ByVal sText As String) As List(Of String)
+        Dim lstUnits As New List(Of String)
+        Dim iStart As Integer = 0
+        Dim iDepth As Integer = 0
+        Dim iCaseDepth As Integer = 0
+        Dim sFirst As String = ""
+        Dim sPrev As String = ""
+        Dim bValues As Boolean = False
+        Dim bSelect As Boolean = False
+        Dim i As Integer = 0
+
+        Dim Flush = Sub(ByVal iEnd As Integer)
+                        Dim sUnit As String = sText.Substring(iStart, iEnd - iStart).Trim()
+                        If sUnit <> "" Then lstUnits.Add(sUnit)
+                        iStart = iEnd
+                        sFirst = "" : bValues = False : bSelect = False
+                    End Sub
+
+        Do While i < sText.Length
+            Dim c As Char = sText(i)
+            If c = "("c Then
+                iDepth += 1 : i += 1
+            ElseIf c = ")"c Then
+                iDepth -= 1 : i += 1
+            ElseIf c = ";"c AndAlso iDepth <= 0 Then
+                Flush(i) : iStart = i + 1 : i += 1
+            ElseIf (Char.IsLetter(c) OrElse c = "_"c OrElse c = "@"c) AndAlso (i = 0 OrElse Not IsWordChar(sText(i - 1))) Then
+                Dim iEnd As Integer = i
+                Do While iEnd < sText.Length AndAlso IsWordChar(sText(iEnd))
+                    iEnd += 1
+                Loop
+                Dim sWord As String = sText.Substring(i, iEnd - i).ToUpperInvariant()
+                If iDepth <= 0 Then
+                    Dim sNext As String = NextWord(sText, iEnd)
+                    Dim bBefore As Boolean = False
+                    Dim bAfter As Boolean = False
+                    If sWord = "CASE" Then
+                        iCaseDepth += 1
+                    ElseIf sWord = "END" AndAlso iCaseDepth > 0 Then
+                        iCaseDepth -= 1
+                    ElseIf _sStatementWords.Contains(sWord) Then
+                        bBefore = Not ((sWord = "DELETE" OrElse sWord = "UPDATE") AndAlso (sPrev = "ON" OrElse sPrev = "FOR"))
+                    ElseIf sWord = "SELECT" Then
+                        bBefore = Not (sPrev = "UNION" OrElse sPrev = "ALL" OrElse sPrev = "EXCEPT" OrElse sPrev = "INTERSECT" OrElse sPrev = "AS" OrElse
+                                       sFirst = "WITH" OrElse (sFirst = "INSERT" AndAlso Not bValues AndAlso Not bSelect))
+                    ElseIf sWord = "SET" Then
+                        bBefore = sNext.StartsWith("@") OrElse _sSetOptions.Contains(sNext)
+                    ElseIf sWord = "BEGIN" Then
+                        bBefore = True
+                        bAfter = Not (sNext = "TRAN" OrElse sNext = "TRANSACTION")
+                    ElseIf (sWord = "ELSE" AndAlso iCaseDepth = 0) OrElse sWord = "END" Then
+                        bBefore = True : bAfter = True
+                    End If
+                    If bBefore Then Flush(i)
+                    If bAfter Then Flush(iEnd)
+                    If sFirst = "" AndAlso Not bAfter Then sFirst = sWord
+                    If sWord = "VALUES" Then bValues = True
+                    If sWord = "SELECT" Then bSelect = True
+                End If
+                sPrev = sWord
+                i = iEnd
+            Else
+                i += 1
+            End If
+        Loop
+        Flush(sText.Length)
+
+        Return lstUnits
+    End Function
+
+    Private Function NextWord(ByVal sText As String, ByVal iFrom As Integer) As String
+        Dim mtcWord As Match = Regex.Match(sText.Substring(iFrom), "^\s*([@\w]+)")
+        Return If(mtcWord.Success, mtcWord.Groups(1).Value.ToUpperInvariant(), "")
+    End Function
+
+#End Region
+
+#Region "Rewrites of one statement"
+
+    ''' <summary>Rewrites one masked statement from T-SQL / Access SQL to SQLite.</summary>
+    Friend Function RewriteStatement(ByVal sText As String) As String
+        ' dbo. prefix (the bracketed [dbo]. went in Mask).
+        sText = Regex.Replace(sText, "\bdbo\s*\.\s*", "", RX_OPT)
+        ' Table hints: WITH (NOLOCK), (NOLOCK).
+        sText = Regex.Replace(sText, "(\bWITH\s*)?\(\s*NOLOCK\s*\)", " ", RX_OPT)
+        ' Last identity value of this connection.
+        sText = Regex.Replace(sText, "@@IDENTITY\b|\bSCOPE_IDENTITY\s*\(\s*\)", "last_insert_rowid()", RX_OPT)
+        ' Text + text: + beside a text literal joins strings (||), as it does in SQL Server.
+        sText = Regex.Replace(sText, "(?<=\x01\d+\x01\s*)\+|\+(?=\s*\x01\d+\x01)", "||")
+        ' Rows changed by the last INSERT/UPDATE/DELETE.
+        sText = Regex.Replace(sText, "@@ROWCOUNT\b", "changes()", RX_OPT)
+        ' ISNULL(a, b) is a keyword in SQLite: IFNULL does the same.
+        sText = Regex.Replace(sText, "\bISNULL\s*\(", "IFNULL(", RX_OPT)
+        ' The date part of DATEADD/DATEDIFF/DATEPART goes in as text to the stand-in's functions.
+        sText = Regex.Replace(sText, "\b(DATEADD|DATEDIFF|DATEPART|DATENAME)\s*\(\s*(\w+)\s*,", "$1('$2',", RX_OPT)
+        ' LEFT( and RIGHT( are join words in SQLite.
+        sText = Regex.Replace(sText, "\b(LEFT|RIGHT)\s*\((?!\s*SELECT\b)", "T_$1(", RX_OPT)
+        ' DELETE [Table] WHERE .. : SQLite needs FROM.
+        sText = Regex.Replace(sText, "^\s*DELETE\s+(?!FROM\b)", "DELETE FROM ", RX_OPT)
+        ' Transaction words.
+        sText = Regex.Replace(sText, "^\s*BEGIN\s+TRAN(SACTION)?\b.*$", "BEGIN TRANSACTION", RX_OPT Or RegexOptions.Singleline)
+        sText = Regex.Replace(sText, "^\s*(COMMIT|ROLLBACK)(\s+TRAN(SACTION)?\b.*)?$", "$1", RX_OPT Or RegexOptions.Singleline)
+        ' CREATE TABLE: identity keys, (MAX) lengths, clustering words, case-insensitive text as in SQL Server's default collation.
+        If Regex.IsMatch(sText, "^\s*CREATE\s+TABLE\b", RX_OPT) Then
+            sText = Regex.Replace(sText, "\b(BIG|SMALL|TINY)?INT\s+IDENTITY\s*(\(\s*\d+\s*,\s*\d+\s*\))?(\s+NOT\s+NULL)?(\s+PRIMARY\s+KEY)?(\s+(NON)?CLUSTERED)?", "INTEGER PRIMARY KEY AUTOINCREMENT", RX_OPT)
+            sText = Regex.Replace(sText, "\b(N?VARCHAR|N?CHAR|N?TEXT)\s*(\(\s*(\d+|MAX)\s*\))?", "$0 COLLATE NOCASE", RX_OPT)
+            sText = Regex.Replace(sText, "\b(NON)?CLUSTERED\b", "", RX_OPT)
+        End If
+        sText = Regex.Replace(sText, "\(\s*MAX\s*\)", "", RX_OPT)
+        ' CONVERT(type, value[, style]) becomes CAST(value AS type); CAST to dates goes to the stand-in's functions.
+        sText = RewriteCalls(sText, "CONVERT", Function(lstArgs) If(lstArgs.Count < 2, Nothing, "CAST(" & lstArgs(1) & " AS " & lstArgs(0) & ")"))
+        sText = RewriteCalls(sText, "CAST", AddressOf RewriteCast)
+        ' (SELECT ..) UNION (SELECT ..): SQLite takes no bracketed SELECT in a compound, but takes it as a FROM.
+        If sText.TrimStart().StartsWith("(") Then sText = RewriteBracketedCompound(sText)
+        ' TOP n becomes LIMIT n at the end of its SELECT.
+        sText = RewriteTop(sText)
+        Return sText
+    End Function
+
+    Private Function RewriteCast(ByVal lstArgs As List(Of String)) As String
+        If lstArgs.Count <> 1 Then Return Nothing
+        Dim mtcAs As Match = Regex.Match(lstArgs(0), "^(.*)\bAS\s+(\w+)\s*(\([^()]*\))?\s*$", RX_OPT Or RegexOptions.Singleline)
+        If Not mtcAs.Success Then Return Nothing
+        Select Case mtcAs.Groups(2).Value.ToUpperInvariant()
+            Case "DATE"
+                Return "T_DATE(" & mtcAs.Groups(1).Value & ")"
+            Case "DATETIME", "SMALLDATETIME", "DATETIME2"
+                Return "T_DATETIME(" & mtcAs.Groups(1).Value & ")"
+            Case Else
+                Return Nothing
+        End Select
+    End Function
+
+    ''' <summary>Finds NAME( .. ) calls (innermost first) and lets fnRewrite give new text from the top-level arguments (Nothing keeps the call).</summary>
+    Private Function RewriteCalls(ByVal sText As String, ByVal sName As String, ByVal fnRewrite As Func(Of List(Of String), String)) As String
+        Dim rgxCall As New Regex("\b" & sName & "\s*\(", RX_OPT)
+        Dim iFrom As Integer = sText.Length
+        Do
+            ' Right to left, so nested calls are rewritten before the call around them.
+            Dim mtcCall As Match = Nothing
+            For Each mtcTry As Match In rgxCall.Matches(sText)
+                If mtcTry.Index < iFrom Then mtcCall = mtcTry
+            Next
+            If mtcCall Is Nothing Then Exit Do
+            iFrom = mtcCall.Index
+            Dim lstArgs As New List(Of String)
+            Dim iDepth As Integer = 0
+            Dim iArgStart As Integer = mtcCall.Index + mtcCall.Length
+            Dim iClose As Integer = -1
+            For i As Integer = iArgStart To sText.Length - 1
+                Select Case sText(i)
+                    Case "("c
+                        iDepth += 1
+                    Case ")"c
+                        If iDepth = 0 Then iClose = i : Exit For
+                        iDepth -= 1
+                    Case ","c
+                        If iDepth = 0 Then lstArgs.Add(sText.Substring(iArgStart, i - iArgStart)) : iArgStart = i + 1
+                End Select
+            Next
+            If iClose < 0 Then Continue Do
+            lstArgs.Add(sText.Substring(iArgStart, iClose - iArgStart))
+            Dim sNew As String = fnRewrite(lstArgs)
+            If sNew IsNot Nothing Then sText = sText.Substring(0, mtcCall.Index) & sNew & sText.Substring(iClose + 1)
+        Loop
+        Return sText
+    End Function
+
+    Private Function RewriteBracketedCompound(ByVal sText As String) As String
+        Dim sbText As New StringBuilder
+        Dim iDepth As Integer = 0
+        For i As Integer = 0 To sText.Length - 1
+            If sText(i) = "("c Then
+                If iDepth = 0 AndAlso Regex.IsMatch(sText.Substring(i + 1), "^\s*SELECT\b", RX_OPT) Then sbText.Append(" SELECT * FROM ")
+                iDepth += 1
+            ElseIf sText(i) = ")"c Then
+                iDepth -= 1
+            End If
+            sbText.Append(sText(i))
+        Next
+        Return sbText.ToString()
+    End Function
+
+    Private Function RewriteTop(ByVal sText As String) As String
+        Dim rgxTop As New Regex("\bTOP\s*(?:\(\s*(\d+)\s*\)|(\d+))(\s+PERCENT)?", RX_OPT)
+        Do
+            Dim mtcTop As Match = rgxTop.Match(sText)
+            If Not mtcTop.Success Then Exit Do
+            Dim sCount As String = mtcTop.Groups(1).Value & mtcTop.Groups(2).Value
+            Dim iEnd As Integer = mtcTop.Index + mtcTop.Length
+            Dim iDepth As Integer = 0
+            Dim iInsert As Integer = sText.Length
+            For i As Integer = iEnd To sText.Length - 1
+                If sText(i) = "("c Then
+                    iDepth += 1
+                ElseIf sText(i) = ")"c Then
+                    If iDepth = 0 Then iInsert = i : Exit For
+                    iDepth -= 1
+                End If
+            Next
+            sText = sText.Substring(0, mtcTop.Index) & " " & sText.Substring(iEnd, iInsert - iEnd) & " LIMIT " & sCount & " " & sText.Substring(iInsert)
+        Loop
+        Return sText
+    End Function
+
+#End Region
+
+End Module

@@ -1,0 +1,292 @@
+' Stand-in for SQL Server and the MS Access engine on SQLite (Mono.Data.Sqlite): not a database server.
+' A command runs a T-SQL batch: it splits it into statements (SqlRewrites), keeps DECLAREd
+' variables, follows IF [NOT] EXISTS .. ELSE and BEGIN .. END, and hands each statement, rewritten,
+' to SQLite. Result sets come back as DataTables through a DataTableReader.
+Imports System.Text.RegularExpressions
+
+Public Class StandInCommand
+    Inherits DbCommand
+
+    Private _conConnection As StandInConnection
+    Private _trnTransaction As StandInTransaction
+    Private ReadOnly _cmdParameters As New SqliteCommand()
+    Private _sCommandText As String = ""
+
+    Public Sub New()
+    End Sub
+
+    Public Sub New(ByVal sCommandText As String, ByVal conConnection As StandInConnection)
+        _sCommandText = sCommandText
+        _conConnection = conConnection
+    End Sub
+
+    Public Overrides Property CommandText As String
+        Get
+            Return _sCommandText
+        End Get
+        Set(value As String)
+            _sCommandText = If(value, "")
+        End Set
+    End Property
+
+    Public Overrides Property CommandTimeout As Integer = 30
+    Public Overrides Property CommandType As CommandType = CommandType.Text
+    Public Overrides Property DesignTimeVisible As Boolean
+    Public Overrides Property UpdatedRowSource As UpdateRowSource = UpdateRowSource.None
+
+    Protected Overrides Property DbConnection As DbConnection
+        Get
+            Return _conConnection
+        End Get
+        Set(value As DbConnection)
+            _conConnection = CType(value, StandInConnection)
+        End Set
+    End Property
+
+    Protected Overrides Property DbTransaction As DbTransaction
+        Get
+            Return _trnTransaction
+        End Get
+        Set(value As DbTransaction)
+            _trnTransaction = CType(value, StandInTransaction)
+        End Set
+    End Property
+
+    Protected Overrides ReadOnly Property DbParameterCollection As DbParameterCollection
+        Get
+            Return _cmdParameters.Parameters
+        End Get
+    End Property
+
+    Public Overrides Sub Cancel()
+    End Sub
+
+    Public Overrides Sub Prepare()
+    End Sub
+
+    Protected Overrides Function CreateDbParameter() As DbParameter
+        Return New SqliteParameter()
+    End Function
+
+    Public Overrides Function ExecuteNonQuery() As Integer
+        Return Run().RecordsAffected
+    End Function
+
+    Public Overrides Function ExecuteScalar() As Object
+        For Each dtResult As DataTable In Run().Tables
+            If dtResult.Rows.Count > 0 AndAlso dtResult.Columns.Count > 0 Then Return dtResult.Rows(0)(0)
+            Return Nothing
+        Next
+        Return Nothing
+    End Function
+
+    Protected Overrides Function ExecuteDbDataReader(behavior As CommandBehavior) As DbDataReader
+        Dim typResult As BatchResult = Run()
+        If typResult.Tables.Count = 0 Then typResult.Tables.Add(New DataTable())
+        ' The rows are read already, so the connection may close now.
+        If (behavior And CommandBehavior.CloseConnection) <> 0 Then _conConnection.Close()
+        Return New DataTableReader(typResult.Tables.ToArray())
+    End Function
+
+#Region "Batch"
+
+    Private Class BatchResult
+        Public ReadOnly Tables As New List(Of DataTable)
+        Public RecordsAffected As Integer = 0
+    End Class
+
+    Private Class BatchState
+        Public Masked As SqlRewrites.MaskedSql
+        Public Units As List(Of String)
+        Public Position As Integer
+        Public ReadOnly Variables As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
+        Public ReadOnly Result As New BatchResult
+        Public IsSingle As Boolean
+    End Class
+
+    ''' <summary>Runs the batch; any failure leaves as a DbException.</summary>
+    Private Function Run() As BatchResult
+        If _conConnection Is Nothing OrElse _conConnection.State <> ConnectionState.Open Then
+            Throw New StandInException("The connection is not open.")
+        End If
+        Try
+            Dim sText As String = _sCommandText
+            If CommandType = CommandType.StoredProcedure Then sText = "EXEC " & sText
+            Dim typState As New BatchState
+            typState.Masked = SqlRewrites.Mask(sText)
+            typState.Units = SqlRewrites.SplitStatements(typState.Masked.Text)
+            typState.IsSingle = typState.Units.Count = 1
+            Do While typState.Position < typState.Units.Count
+                RunUnit(typState, True)
+            Loop
+            Return typState.Result
+        Catch ex As DbException
+            Throw
+        Catch ex As Exception
+            Throw New StandInException(ex.Message, ex)
+        End Try
+    End Function
+
+    ''' <summary>Runs (or, when bExecute is False, skips) the unit at Position: a statement, an IF with its ELSE, or a BEGIN .. END block.</summary>
+    Private Sub RunUnit(ByVal typState As BatchState, ByVal bExecute As Boolean)
+        Dim sUnit As String = typState.Units(typState.Position)
+        Dim sWord As String = Regex.Match(sUnit, "^[@\w]+").Value.ToUpperInvariant()
+        typState.Position += 1
+
+        Select Case sWord
+            Case "BEGIN"
+                If Regex.IsMatch(sUnit, "^BEGIN\s+TRAN", RegexOptions.IgnoreCase) Then
+                    If bExecute Then RunStatement(typState, sUnit)
+                    Exit Select
+                End If
+                Do While typState.Position < typState.Units.Count AndAlso Not typState.Units(typState.Position).Equals("END", StringComparison.OrdinalIgnoreCase)
+                    RunUnit(typState, bExecute)
+                Loop
+                typState.Position += 1
+            Case "IF"
+                Dim bCondition As Boolean = False
+                If bExecute Then bCondition = Convert.ToInt64(Evaluate(typState, "CASE WHEN " & sUnit.Substring(2) & " THEN 1 ELSE 0 END")) = 1
+                If typState.Position < typState.Units.Count Then RunUnit(typState, bExecute AndAlso bCondition)
+                If typState.Position < typState.Units.Count AndAlso typState.Units(typState.Position).Equals("ELSE", StringComparison.OrdinalIgnoreCase) Then
+                    typState.Position += 1
+                    If typState.Position < typState.Units.Count Then RunUnit(typState, bExecute AndAlso Not bCondition)
+                End If
+            Case "DECLARE"
+                If Not bExecute Then Exit Select
+                For Each mtcVar As Match In Regex.Matches(sUnit.Substring(7), "(@\w+)\s+(?:AS\s+)?\w+(?:\s*\([^)]*\))?(?:\s*=\s*([^,]+))?", RegexOptions.IgnoreCase)
+                    typState.Variables(mtcVar.Groups(1).Value) = If(mtcVar.Groups(2).Success, Evaluate(typState, mtcVar.Groups(2).Value), DBNull.Value)
+                Next
+            Case "SET"
+                If Not bExecute Then Exit Select
+                Dim mtcSet As Match = Regex.Match(sUnit, "^SET\s+(@\w+)\s*=\s*(.*)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+                ' SET NOCOUNT, IDENTITY_INSERT, ANSI_.. and other options mean nothing here.
+                If mtcSet.Success Then typState.Variables(mtcSet.Groups(1).Value) = Evaluate(typState, mtcSet.Groups(2).Value)
+            Case "EXEC", "EXECUTE"
+                If bExecute Then Throw New StandInException("Stored procedures do not exist in the SQL Server stand-in: " & SqlRewrites.Unmask(sUnit, typState.Masked))
+            Case "PRINT", "ELSE", "END", "RETURN"
+            Case Else
+                If Not bExecute Then Exit Select
+                Dim mtcAssign As Match = Regex.Match(sUnit, "^SELECT\s+(@\w+)\s*=\s*(.*)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+                If mtcAssign.Success Then
+                    ' SELECT @var = expression FROM ..: the last row's value.
+                    Dim dtValue As DataTable = RunStatement(typState, "SELECT " & mtcAssign.Groups(2).Value, False)
+                    If dtValue IsNot Nothing AndAlso dtValue.Rows.Count > 0 Then typState.Variables(mtcAssign.Groups(1).Value) = dtValue.Rows(dtValue.Rows.Count - 1)(0)
+                Else
+                    RunStatement(typState, sUnit)
+                End If
+        End Select
+    End Sub
+
+    Private Function Evaluate(ByVal typState As BatchState, ByVal sExpression As String) As Object
+        Dim dtValue As DataTable = RunStatement(typState, "SELECT " & sExpression, False)
+        If dtValue Is Nothing OrElse dtValue.Rows.Count = 0 Then Return DBNull.Value
+        Return dtValue.Rows(0)(0)
+    End Function
+
+    ''' <summary>Rewrites and runs one masked statement; its rows are added to the result when bKeep.</summary>
+    Private Function RunStatement(ByVal typState As BatchState, ByVal sUnit As String, Optional ByVal bKeep As Boolean = True) As DataTable
+        Dim sSQL As String = SqlRewrites.Unmask(SqlRewrites.RewriteStatement(sUnit), typState.Masked)
+        Dim dtResult As DataTable = Nothing
+
+        Using cmdSqlite As New SqliteCommand(sSQL, _conConnection.InnerConnection)
+            Dim trnCurrent As StandInTransaction = If(_trnTransaction, _conConnection.CurrentTransaction)
+            If trnCurrent IsNot Nothing AndAlso trnCurrent.InnerTransaction IsNot Nothing Then cmdSqlite.Transaction = trnCurrent.InnerTransaction
+            cmdSqlite.CommandTimeout = CommandTimeout
+            For Each prmCaller As SqliteParameter In _cmdParameters.Parameters
+                If typState.IsSingle OrElse String.IsNullOrEmpty(prmCaller.ParameterName) OrElse sSQL.IndexOf(prmCaller.ParameterName, StringComparison.OrdinalIgnoreCase) >= 0 Then
+                    cmdSqlite.Parameters.Add(CType(CType(prmCaller, ICloneable).Clone(), SqliteParameter))
+                End If
+            Next
+            For Each mtcVar As Match In Regex.Matches(sUnit, "(?<!@)@\w+")
+                If typState.Variables.ContainsKey(mtcVar.Value) AndAlso Not cmdSqlite.Parameters.Contains(mtcVar.Value) Then
+                    cmdSqlite.Parameters.Add(New SqliteParameter(mtcVar.Value, typState.Variables(mtcVar.Value)))
+                End If
+            Next
+
+            Using rdrResult As SqliteDataReader = cmdSqlite.ExecuteReader()
+                If rdrResult.FieldCount > 0 Then
+                    dtResult = ReadTable(rdrResult)
+                    If bKeep Then typState.Result.Tables.Add(dtResult)
+                ElseIf rdrResult.RecordsAffected > 0 AndAlso Regex.IsMatch(sUnit, "^(INSERT|UPDATE|DELETE)\b", RegexOptions.IgnoreCase) Then
+                    typState.Result.RecordsAffected += rdrResult.RecordsAffected
+                End If
+            End Using
+        End Using
+
+        Return dtResult
+    End Function
+
+    ''' <summary>
+    ''' Reads a result set into a DataTable without key constraints; repeated names get 1, 2, ..
+    ''' (as SqlClient's adapters do); a column without declared type takes the type of its values.
+    ''' </summary>
+    Private Shared Function ReadTable(ByVal rdrResult As SqliteDataReader) As DataTable
+        Dim dtResult As New DataTable("Table")
+        Dim lstRows As New List(Of Object())
+        Do While rdrResult.Read()
+            Dim oValues(rdrResult.FieldCount - 1) As Object
+            For i As Integer = 0 To rdrResult.FieldCount - 1
+                Try
+                    oValues(i) = rdrResult.GetValue(i)
+                Catch ex As FormatException
+                    ' A text the declared type cannot read (a date in another form) stays text.
+                    oValues(i) = rdrResult.GetString(i)
+                End Try
+            Next
+            lstRows.Add(oValues)
+        Loop
+
+        For iColumn As Integer = 0 To rdrResult.FieldCount - 1
+            Dim i As Integer = iColumn
+            Dim sName As String = rdrResult.GetName(i)
+            If sName = "" Then sName = "Column" & (i + 1)
+            Dim sUnique As String = sName
+            Dim iSuffix As Integer = 0
+            Do While dtResult.Columns.Contains(sUnique)
+                iSuffix += 1
+                sUnique = sName & iSuffix
+            Loop
+            Dim typColumn As Type = Nothing
+            For Each oValues As Object() In lstRows
+                If oValues(i) Is DBNull.Value Then Continue For
+                Dim typValue As Type = oValues(i).GetType()
+                If typColumn Is Nothing OrElse typColumn Is typValue Then
+                    typColumn = typValue
+                ElseIf IsNumber(typColumn) AndAlso IsNumber(typValue) Then
+                    typColumn = If(typColumn Is GetType(Decimal) OrElse typValue Is GetType(Decimal), GetType(Decimal), GetType(Double))
+                Else
+                    typColumn = GetType(Object)
+                End If
+            Next
+            ' A computed column (no declared type) holding dates as text is a datetime, as in SQL Server.
+            Dim bDates As Boolean = typColumn Is GetType(String) AndAlso String.IsNullOrEmpty(rdrResult.GetDataTypeName(i)) AndAlso
+                                    lstRows.TrueForAll(Function(oValues) oValues(i) Is DBNull.Value OrElse SqlRewrites.IsDateText(CStr(oValues(i))))
+            If bDates Then
+                typColumn = GetType(DateTime)
+                For Each oValues As Object() In lstRows
+                    Dim dtValue As DateTime
+                    If oValues(i) IsNot DBNull.Value AndAlso SqlRewrites.ToDate(oValues(i), dtValue) Then oValues(i) = dtValue
+                Next
+            End If
+            If typColumn Is Nothing Then typColumn = rdrResult.GetFieldType(i)
+            If typColumn Is Nothing OrElse typColumn Is GetType(DBNull) Then typColumn = GetType(Object)
+            dtResult.Columns.Add(sUnique, typColumn)
+        Next
+
+        dtResult.BeginLoadData()
+        For Each oValues As Object() In lstRows
+            dtResult.Rows.Add(oValues)
+        Next
+        dtResult.EndLoadData()
+        dtResult.AcceptChanges()
+        Return dtResult
+    End Function
+
+    Private Shared Function IsNumber(ByVal typValue As Type) As Boolean
+        Return typValue Is GetType(Long) OrElse typValue Is GetType(Integer) OrElse typValue Is GetType(Double) OrElse typValue Is GetType(Decimal) OrElse
+               typValue Is GetType(Short) OrElse typValue Is GetType(Byte) OrElse typValue Is GetType(Single)
+    End Function
+
+#End Region
+
+End Class

@@ -1,0 +1,182 @@
+' Stand-in for SQL Server and the MS Access engine on SQLite (Mono.Data.Sqlite): not a database server.
+' A connection takes an ordinary SQL Server connection string (Initial Catalog X is the SQLite file
+' X.sqlite in appSettings "SqlStandInDataFolder", default the current directory) or an Access/OleDb
+' one (Provider=..;Data Source=file: that file itself, as SQLite). A file that does not exist yet is
+' built from the T-SQL script <catalog or file name>.sql (else LANTAVIA.sql for a catalog) in
+' appSettings "SqlStandInSchemaFolder", default the db folder beside the running program.
+Imports System.Configuration
+Imports System.IO
+
+Public Class StandInConnection
+    Inherits DbConnection
+
+    Private _sConnectionString As String = ""
+    Private _sDataSource As String = ""
+    Private _sDatabase As String = ""
+    Private _bAccessFile As Boolean = False
+    Private _conInner As SqliteConnection
+    Private _eState As ConnectionState = ConnectionState.Closed
+
+    Shared Sub New()
+        StandInFunctions.Register()
+    End Sub
+
+    Public Sub New()
+    End Sub
+
+    Public Sub New(ByVal sConnectionString As String)
+        ConnectionString = sConnectionString
+    End Sub
+
+    Friend ReadOnly Property InnerConnection As SqliteConnection
+        Get
+            Return _conInner
+        End Get
+    End Property
+
+    Friend Property CurrentTransaction As StandInTransaction
+
+    Public Overrides Property ConnectionString As String
+        Get
+            Return _sConnectionString
+        End Get
+        Set(value As String)
+            _sConnectionString = If(value, "")
+            Dim csbParts As New DbConnectionStringBuilder()
+            csbParts.ConnectionString = _sConnectionString
+            _sDataSource = FirstPart(csbParts, "Data Source", "Server", "Address", "Addr", "Network Address", "DBQ")
+            _sDatabase = FirstPart(csbParts, "Initial Catalog", "Database")
+            _bAccessFile = csbParts.ContainsKey("Provider") OrElse csbParts.ContainsKey("DBQ") OrElse
+                           (_sDatabase = "" AndAlso Path.HasExtension(_sDataSource) AndAlso Not _sDataSource.Contains(","))
+            If _bAccessFile Then _sDatabase = Path.GetFileNameWithoutExtension(LocalPath(_sDataSource))
+            If _sDatabase = "" Then _sDatabase = "master"
+        End Set
+    End Property
+
+    Private Shared Function FirstPart(ByVal csbParts As DbConnectionStringBuilder, ByVal ParamArray sKeys() As String) As String
+        For Each sKey As String In sKeys
+            Dim oValue As Object = Nothing
+            If csbParts.TryGetValue(sKey, oValue) AndAlso Convert.ToString(oValue) <> "" Then Return Convert.ToString(oValue).Trim()
+        Next
+        Return ""
+    End Function
+
+    Private Shared Function LocalPath(ByVal sPath As String) As String
+        If Path.DirectorySeparatorChar <> "\"c Then sPath = sPath.Replace("\"c, Path.DirectorySeparatorChar)
+        Return sPath
+    End Function
+
+    Public Overrides ReadOnly Property Database As String
+        Get
+            Return _sDatabase
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property DataSource As String
+        Get
+            Return _sDataSource
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property ServerVersion As String
+        Get
+            Return "SQLite stand-in " & If(_conInner IsNot Nothing AndAlso _eState = ConnectionState.Open, _conInner.ServerVersion, "")
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property State As ConnectionState
+        Get
+            Return _eState
+        End Get
+    End Property
+
+    ''' <summary>The SQLite file this connection string names.</summary>
+    Public ReadOnly Property FilePath As String
+        Get
+            If _bAccessFile Then Return Path.GetFullPath(LocalPath(_sDataSource))
+            Dim sFolder As String = ConfigurationManager.AppSettings("SqlStandInDataFolder")
+            If String.IsNullOrEmpty(sFolder) Then sFolder = Directory.GetCurrentDirectory()
+            Return Path.GetFullPath(Path.Combine(LocalPath(sFolder), _sDatabase & ".sqlite"))
+        End Get
+    End Property
+
+    Public Overrides Sub Open()
+        If _eState = ConnectionState.Open Then Return
+        Try
+            Dim sFile As String = FilePath
+            If Not File.Exists(sFile) Then CreateDatabaseFile(sFile)
+            ' Write-ahead log: readers on other connections are not blocked by a writer (as SQL Server's row locks mostly allow).
+            _conInner = New SqliteConnection("Data Source=" & sFile & ";Version=3;Journal Mode=WAL;")
+            _conInner.Open()
+            _eState = ConnectionState.Open
+        Catch ex As DbException
+            Throw
+        Catch ex As Exception
+            Throw New StandInException("Cannot open the stand-in database: " & ex.Message, ex)
+        End Try
+    End Sub
+
+    Public Overrides Sub Close()
+        If CurrentTransaction IsNot Nothing Then CurrentTransaction.Rollback()
+        If _conInner IsNot Nothing Then _conInner.Dispose()
+        _conInner = Nothing
+        _eState = ConnectionState.Closed
+    End Sub
+
+    Public Overrides Sub ChangeDatabase(databaseName As String)
+        Dim bOpen As Boolean = _eState = ConnectionState.Open
+        Close()
+        _bAccessFile = False
+        _sDatabase = databaseName
+        If bOpen Then Open()
+    End Sub
+
+    Protected Overrides Function BeginDbTransaction(isolationLevel As IsolationLevel) As DbTransaction
+        If _eState <> ConnectionState.Open Then Throw New StandInException("The connection is not open.")
+        If CurrentTransaction IsNot Nothing Then Throw New StandInException("A transaction is already running on this connection.")
+        CurrentTransaction = New StandInTransaction(Me, _conInner.BeginTransaction(), isolationLevel)
+        Return CurrentTransaction
+    End Function
+
+    Protected Overrides Function CreateDbCommand() As DbCommand
+        Return New StandInCommand("", Me)
+    End Function
+
+    Protected Overrides Sub Dispose(disposing As Boolean)
+        If disposing Then Close()
+        MyBase.Dispose(disposing)
+    End Sub
+
+    ''' <summary>Builds a new database file from its T-SQL script (tables and seed rows), into a temporary file first.</summary>
+    Private Sub CreateDatabaseFile(ByVal sFile As String)
+        Dim sFolder As String = ConfigurationManager.AppSettings("SqlStandInSchemaFolder")
+        If String.IsNullOrEmpty(sFolder) Then sFolder = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "db")
+        sFolder = LocalPath(sFolder)
+        Dim sScript As String = Path.Combine(sFolder, _sDatabase & ".sql")
+        If Not File.Exists(sScript) AndAlso Not _bAccessFile Then sScript = Path.Combine(sFolder, "LANTAVIA.sql")
+        If Not File.Exists(sScript) Then Throw New StandInException("Database file " & sFile & " does not exist and there is no schema script " & sScript)
+
+        Dim sTemp As String = sFile & ".building"
+        If File.Exists(sTemp) Then File.Delete(sTemp)
+        If Not String.IsNullOrEmpty(Path.GetDirectoryName(sTemp)) Then Directory.CreateDirectory(Path.GetDirectoryName(sTemp))
+        Using conBuild As New StandInConnection()
+            conBuild._sDatabase = _sDatabase
+            conBuild._conInner = New SqliteConnection("Data Source=" & sTemp & ";Version=3;")
+            conBuild._conInner.Open()
+            conBuild._eState = ConnectionState.Open
+            Using trnBuild As DbTransaction = conBuild.BeginTransaction()
+                For Each sBatch As String In SqlRewrites.SplitGo(File.ReadAllText(sScript))
+                    If sBatch.Trim() = "" Then Continue For
+                    Using cmdBuild As DbCommand = conBuild.CreateCommand()
+                        cmdBuild.CommandText = sBatch
+                        cmdBuild.Transaction = trnBuild
+                        cmdBuild.ExecuteNonQuery()
+                    End Using
+                Next
+                trnBuild.Commit()
+            End Using
+        End Using
+        File.Move(sTemp, sFile)
+    End Sub
+
+End Class
