@@ -35,6 +35,10 @@ Public Class Listing
     Public Property ID As Long
     ''' <summary>The code (second column) of the row picked.</summary>
     Public Property Code As String = ""
+    ''' <summary>When True the search conditions must equal a column's whole value, not part of it.</summary>
+    Public Property ExactMatch As Boolean
+    ''' <summary>True once ListData has filled the grid.</summary>
+    Public Property HasListed As Boolean
 
     Public Sub New()
         MyBase.New()
@@ -67,9 +71,11 @@ Public Class Listing
     ''' <summary>Runs the grid's query and keeps the rows that contain every search condition.</summary>
     Public Overridable Sub ListData()
         Try
+            dgListing.QueryObject = QueryObject
             dgListing.RefreshData(False)
             Dim dtvRows As DataView = TryCast(dgListing.DataSource, DataView)
             If dtvRows Is Nothing Then Exit Sub
+            HasListed = True
 
             Dim lstConditions As New List(Of String)
             For Each tpgCondition As DevExpress.XtraTab.XtraTabPage In lstCondition.TabPages
@@ -82,7 +88,11 @@ Public Class Listing
                 Dim sValue As String = sCondition.Replace("'", "''").Replace("[", "[[]").Replace("*", "[*]").Replace("%", "[%]")
                 Dim lstAny As New List(Of String)
                 For Each dclColumn As DataColumn In dtvRows.Table.Columns
-                    lstAny.Add("CONVERT([" & dclColumn.ColumnName.Replace("]", "\]") & "], 'System.String') LIKE '*" & sValue & "*'")
+                    If ExactMatch Then
+                        lstAny.Add("CONVERT([" & dclColumn.ColumnName.Replace("]", "\]") & "], 'System.String') = '" & sCondition.Replace("'", "''") & "'")
+                    Else
+                        lstAny.Add("CONVERT([" & dclColumn.ColumnName.Replace("]", "\]") & "], 'System.String') LIKE '*" & sValue & "*'")
+                    End If
                 Next
                 If lstAny.Count > 0 Then lstFilter.Add("(" & String.Join(" OR ", lstAny) & ")")
             Next

@@ -47,6 +47,13 @@ Public Class AdvancedTextBox
         End Set
     End Property
 
+    ''' <summary>True when the text shown is the record last found (it was not typed over since).</summary>
+    Public ReadOnly Property IsExactMatch As Boolean
+        Get
+            Return Me.Text = "" OrElse (_typLookup.ID <> 0 AndAlso Me.Text = _sLookedUpText)
+        End Get
+    End Property
+
     ''' <summary>What the box shows of the record it holds.</summary>
     Public Property Display As DisplayMode = DisplayMode.Codes
 

@@ -55,12 +55,11 @@ Public Class Handler
     End Property
 
     ''' <summary>
-    ''' A box is shown only in an interactive program that is not a server and has not suppressed
-    ''' its messages.
+    ''' A box is shown only by a program that is not a server and has not suppressed its messages.
     ''' </summary>
     Private ReadOnly Property CanShowMessages As Boolean
         Get
-            Return Not SuppressMessages AndAlso Not _bServerMode AndAlso Environment.UserInteractive
+            Return Not SuppressMessages AndAlso Not _bServerMode
         End Get
     End Property
 
@@ -117,14 +116,15 @@ Public Class Handler
 
             SyncLock _objLock
                 Using conLog As DbConnection = dpfFactory.CreateConnection()
-                    conLog.ConnectionString = If(bPositional AndAlso sProvider.EndsWith(".OleDb", StringComparison.OrdinalIgnoreCase),
-                                                 "Provider=Microsoft.Jet.OLEDB.4.0;", "") & "Data Source=" & sPath
+                    Dim csbBuilder As New DbConnectionStringBuilder()
+                    csbBuilder("Provider") = "Microsoft.ACE.OLEDB.12.0"
+                    csbBuilder("Data Source") = sPath
+                    conLog.ConnectionString = csbBuilder.ConnectionString
                     conLog.Open()
                     Using cmdInsert As DbCommand = conLog.CreateCommand()
-                        Dim sNames() As String = {"Source", "Description", "Username", "DateTime"}
                         Dim oValues() As Object = {_sApplicationName & "." & sSource, sDescription, UserName, Now}
-                        Dim sMarkers(sNames.Length - 1) As String
-                        For i As Integer = 0 To sNames.Length - 1
+                        Dim sMarkers(oValues.Length - 1) As String
+                        For i As Integer = 0 To oValues.Length - 1
                             Dim prmValue As DbParameter = cmdInsert.CreateParameter()
                             prmValue.ParameterName = "@p" & i
                             prmValue.Value = If(oValues(i), DBNull.Value)

@@ -30,7 +30,7 @@ Public Class XtraDBGrid
     Public Property ColourCache As New Dictionary(Of String, Color)
     Public Property ColourField As String = ""
     Public Property ColourRows As Boolean
-    Public ReadOnly Property TableStyles As New List(Of clsXtraDBGridTableStyle)
+    Public ReadOnly Property TableStyles As New GridTableStylesCollection(Me)
 
     Private ReadOnly _dicSQLVariables As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
     Private _oConnector As Object
@@ -92,6 +92,17 @@ Public Class XtraDBGrid
         Set(ByVal Value As Color)
             _clrHeaderForeColor = Value
             If View IsNot Nothing Then View.Appearance.HeaderPanel.ForeColor = Value
+        End Set
+    End Property
+
+    ''' <summary>The view of the grid (an XtraDBGridView).</summary>
+    Public Shadows Property MainView As XtraDBGridView
+        Get
+            Return TryCast(MyBase.MainView, XtraDBGridView)
+        End Get
+        Set(ByVal Value As XtraDBGridView)
+            MyBase.MainView = Value
+            HookView()
         End Set
     End Property
 
@@ -159,6 +170,38 @@ Public Class XtraDBGrid
             Item(typCell.RowNumber, typCell.ColumnNumber) = Value
         End Set
     End Property
+
+    Public ReadOnly Property Columns_Count As Integer
+        Get
+            Return If(View Is Nothing, 0, View.Columns.Count)
+        End Get
+    End Property
+
+    ''' <summary>Focuses data row iRow.</summary>
+    Public Overloads Sub [Select](ByVal iRow As Integer)
+        CurrentRowIndex = iRow
+    End Sub
+
+    ''' <summary>The names of the context menu items added with AddNewMenu.</summary>
+    Public ReadOnly Property MenuNames As List(Of String)
+        Get
+            Dim lstNames As New List(Of String)
+            If _ctxMenu IsNot Nothing Then
+                For Each tsiItem As ToolStripItem In _ctxMenu.Items
+                    If TypeOf tsiItem Is ToolStripMenuItem Then lstNames.Add(tsiItem.Name)
+                Next
+            End If
+            Return lstNames
+        End Get
+    End Property
+
+    ''' <summary>Shows or hides the context menu item sName.</summary>
+    Public Sub SetMenuVisible(ByVal sName As String, ByVal bVisible As Boolean)
+        If _ctxMenu Is Nothing Then Exit Sub
+        For Each tsiItem As ToolStripItem In _ctxMenu.Items
+            If String.Equals(tsiItem.Name, sName, StringComparison.OrdinalIgnoreCase) Then tsiItem.Visible = bVisible
+        Next
+    End Sub
 
     ''' <summary>The index among the grid's columns of the column showing sFieldName; -1 when none.</summary>
     Public Function ColIndex(ByVal sFieldName As String) As Integer
@@ -263,6 +306,27 @@ Public Class XtraDBGrid
         Return sSQL
     End Function
 
+    ''' <summary>The table styles of the grid; adding or removing one lays the columns out again.</summary>
+    Public Class GridTableStylesCollection
+        Inherits System.Collections.ObjectModel.Collection(Of clsXtraDBGridTableStyle)
+
+        Private ReadOnly _grdOwner As XtraDBGrid
+
+        Friend Sub New(ByVal grdOwner As XtraDBGrid)
+            _grdOwner = grdOwner
+        End Sub
+
+        Protected Overrides Sub InsertItem(ByVal index As Integer, ByVal item As clsXtraDBGridTableStyle)
+            MyBase.InsertItem(index, item)
+            _grdOwner.ApplyColumns()
+        End Sub
+
+        Protected Overrides Sub RemoveItem(ByVal index As Integer)
+            MyBase.RemoveItem(index)
+            _grdOwner.ApplyColumns()
+        End Sub
+    End Class
+
     ''' <summary>Lays the view's columns out again from TableStyles or GridColumnInfo.</summary>
     Public Sub ReApplyGridColumnStyles()
         ApplyColumns()
@@ -305,7 +369,7 @@ Public Class XtraDBGrid
 
     Private ReadOnly Property View As GridView
         Get
-            Return TryCast(Me.MainView, GridView)
+            Return TryCast(MyBase.MainView, GridView)
         End Get
     End Property
 
@@ -321,7 +385,7 @@ Public Class XtraDBGrid
     End Function
 
     ''' <summary>Builds the view's columns from TableStyles (first) or GridColumnInfo.</summary>
-    Private Sub ApplyColumns()
+    Friend Sub ApplyColumns()
         Dim gdvView As GridView = View
         If gdvView Is Nothing Then Exit Sub
 

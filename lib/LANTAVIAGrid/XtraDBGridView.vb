@@ -2,6 +2,14 @@
 Public Class XtraDBGridView
     Inherits DevExpress.XtraGrid.Views.Grid.GridView
 
+    Public Sub New()
+        MyBase.New()
+    End Sub
+
+    Public Sub New(ByVal grdGrid As DevExpress.XtraGrid.GridControl)
+        MyBase.New(grdGrid)
+    End Sub
+
     Public Property AllowDetailRowResizing As Boolean
     ''' <summary>When True the grid keeps the column widths of its configuration as they are.</summary>
     Public Property DontAutoResizeGridConfig As Boolean

@@ -125,9 +125,19 @@ Public Class LANTAVIA_DX_DateEdit
 
 End Class
 
-''' <summary>A TimeEdit (the time picker of the LANTAVIA screens).</summary>
+''' <summary>A TimeEdit (the time picker of the LANTAVIA screens); Value is its edit value.</summary>
 Public Class LANTAVIA_DX_TimeEdit
     Inherits DevExpress.XtraEditors.TimeEdit
+
+    Public Property Value As Object
+        Get
+            Return Me.EditValue
+        End Get
+        Set(ByVal Value As Object)
+            Me.EditValue = Value
+        End Set
+    End Property
+
 End Class
 
 ''' <summary>

@@ -13,10 +13,17 @@ Public Class LANTAVIA_DX_TreeList
 
     ''' <summary>When False a double-click on a node starts nothing.</summary>
     Public Property CanExecuteAction As Boolean = True
+    ''' <summary>When False no node can be expanded.</summary>
+    Public Property CanExpand As Boolean = True
 
     Public Sub New()
         MyBase.New()
         AddHandler Me.NodeCellStyle, AddressOf TreeList_NodeCellStyle
+        AddHandler Me.BeforeExpand, AddressOf TreeList_BeforeExpand
+    End Sub
+
+    Private Sub TreeList_BeforeExpand(ByVal sender As Object, ByVal e As BeforeExpandEventArgs)
+        If Not CanExpand Then e.CanExpand = False
     End Sub
 
     Public Property UISettings As cls_MachineProfile_UISettings
@@ -90,6 +97,35 @@ Public Class LANTAVIA_DX_TreeListNode
 
     Public Sub New(ByVal nodeID As Integer, ByVal owner As TreeListNodes)
         MyBase.New(nodeID, owner)
+    End Sub
+
+    ''' <summary>Opens the node; with bExpandChildren its whole branch.</summary>
+    Public Sub Expand(ByVal bExpandChildren As Boolean)
+        If bExpandChildren Then
+            Me.ExpandAll()
+        Else
+            Me.Expanded = True
+        End If
+    End Sub
+
+    ''' <summary>Closes the node; with bCollapseChildren its whole branch.</summary>
+    Public Sub Collapse(ByVal bCollapseChildren As Boolean)
+        If bCollapseChildren Then
+            For Each ndeChild As TreeListNode In Me.Nodes
+                Dim ndeLANTAVIA As LANTAVIA_DX_TreeListNode = TryCast(ndeChild, LANTAVIA_DX_TreeListNode)
+                If ndeLANTAVIA IsNot Nothing Then
+                    ndeLANTAVIA.Collapse(True)
+                Else
+                    ndeChild.Expanded = False
+                End If
+            Next
+        End If
+        Me.Expanded = False
+    End Sub
+
+    ''' <summary>Takes the node (and its children) out of its tree.</summary>
+    Public Sub Remove()
+        If Me.Owner IsNot Nothing Then Me.Owner.Remove(Me)
     End Sub
 
 End Class

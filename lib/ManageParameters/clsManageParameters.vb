@@ -42,6 +42,8 @@ Public Class clsManageParameters
         lstValues.AddRange(oNamesAndValues)
         Dim dtbParams As DataTable = GetDataTable(sSQL, lstValues.ToArray)
 
+        dtbParams.Columns("Code").ReadOnly = False
+        dtbParams.Columns("Description").ReadOnly = False
         For Each drwParam As DataRow In dtbParams.Rows
             If Not IsDBNull(drwParam("ML_Code")) AndAlso drwParam("ML_Code").ToString <> "" Then drwParam("Code") = drwParam("ML_Code")
             If Not IsDBNull(drwParam("ML_Description")) AndAlso drwParam("ML_Description").ToString <> "" Then drwParam("Description") = drwParam("ML_Description")
@@ -99,28 +101,51 @@ Public Class clsManageParameters
     End Function
 
     ''' <summary>
-    ''' The condition that eSearchType puts on @SearchKey: equality on the column the member names
-    ''' (ID, NumField1, FlagField1, ...), a prefix match for Code_SearchLIKE and Description.
+    ''' The condition that eSearchType puts on @SearchKey: equality on the column it stands for
+    ''' (ID, Code, NumField1, FlagField1, ...), a prefix match for Code_SearchLIKE and Description.
+    ''' Mapped by value, so other names of the same member map alike.
     ''' </summary>
     Private Shared Function GetSearchCondition(ByVal eSearchType As SearchParam_Types, ByRef sSearchKey As String) As String
-        Select Case eSearchType
-            Case SearchParam_Types.Code_EqualTo
-                Return "[Param].[Code] = @SearchKey"
+        Dim iValue As Integer = CInt(eSearchType)
+        Select Case iValue
+            Case SearchParam_Types.ID
+                Return "[Param].[ID] = @SearchKey"
             Case SearchParam_Types.Code_SearchLIKE
                 sSearchKey &= "%"
                 Return "[Param].[Code] LIKE @SearchKey"
             Case SearchParam_Types.Description
                 sSearchKey &= "%"
                 Return "[Param].[Description] LIKE @SearchKey"
+            Case SearchParam_Types.NumField1 To SearchParam_Types.NumField5
+                Return "[Param].[NumField" & (iValue - SearchParam_Types.NumField1 + 1) & "] = @SearchKey"
+            Case SearchParam_Types.FlagField1 To SearchParam_Types.FlagField5
+                Return "[Param].[FlagField" & (iValue - SearchParam_Types.FlagField1 + 1) & "] = @SearchKey"
+            Case SearchParam_Types.Numfield6 To SearchParam_Types.Numfield10
+                Return "[Param].[NumField" & (iValue - SearchParam_Types.Numfield6 + 6) & "] = @SearchKey"
             Case Else
-                If Not [Enum].IsDefined(GetType(SearchParam_Types), eSearchType) Then Return "[Param].[Code] = @SearchKey"
-                Return "[Param].[" & eSearchType.ToString & "] = @SearchKey"
+                Return "[Param].[Code] = @SearchKey"
         End Select
     End Function
 
+    ''' <summary>
+    ''' The column eField stands for, mapped by value; Code for a value it does not name.
+    ''' </summary>
     Private Shared Function GetColumnName(ByVal eField As SearchParam_SortByTypes) As String
-        If Not [Enum].IsDefined(GetType(SearchParam_SortByTypes), eField) Then Return "[Param].[Code]"
-        Return "[Param].[" & eField.ToString & "]"
+        Dim iValue As Integer = CInt(eField)
+        Select Case iValue
+            Case SearchParam_SortByTypes.Description : Return "[Param].[Description]"
+            Case SearchParam_SortByTypes.ID : Return "[Param].[ID]"
+            Case SearchParam_SortByTypes.NumField1, SearchParam_SortByTypes.NumField2
+                Return "[Param].[NumField" & (iValue - SearchParam_SortByTypes.NumField1 + 1) & "]"
+            Case SearchParam_SortByTypes.NumField3 To SearchParam_SortByTypes.NumField5
+                Return "[Param].[NumField" & (iValue - SearchParam_SortByTypes.NumField3 + 3) & "]"
+            Case SearchParam_SortByTypes.FlagField1 To SearchParam_SortByTypes.FlagField5
+                Return "[Param].[FlagField" & (iValue - SearchParam_SortByTypes.FlagField1 + 1) & "]"
+            Case SearchParam_SortByTypes.TextField1 To SearchParam_SortByTypes.TextField5
+                Return "[Param].[TextField" & (iValue - SearchParam_SortByTypes.TextField1 + 1) & "]"
+            Case Else
+                Return "[Param].[Code]"
+        End Select
     End Function
 
     ''' <summary>
@@ -279,7 +304,7 @@ Public Class clsManageParameters
     End Sub
 
     ''' <summary>
-    ''' Shows the rows whose Code or Description starts with sSearchKey (and that meet the
+    ''' Shows the active rows whose Code or Description starts with sSearchKey (and that meet the
     ''' "INNERSQL" condition of htOptions) in a list; lID gets the chosen row's ID, 0 when the user
     ''' cancels. No list is shown while the handler suppresses its messages (a server).
     ''' </summary>
@@ -288,6 +313,12 @@ Public Class clsManageParameters
         Try
             If CentralHandler.SuppressMessages Then Exit Sub
             Dim dtbParams As DataTable = SearchParam(sParam, SearchParam_Types.Code_SearchLIKE, "", SearchParam_SortByTypes.Code, htOptions)
+            If dtbParams.Columns.Contains("Active") Then
+                For Each drwInactive As DataRow In dtbParams.Select("Active = 0")
+                    drwInactive.Delete()
+                Next
+                dtbParams.AcceptChanges()
+            End If
             Dim dtvParams As New DataView(dtbParams)
             Using frmBrowse As New frmBrowseParameter(sParam, dtvParams, sSearchKey)
                 If frmBrowse.ShowDialog(TryCast(frmOwner, IWin32Window)) <> DialogResult.OK OrElse frmBrowse.SelectedRow Is Nothing Then Exit Sub

@@ -279,6 +279,17 @@ Namespace DevExpress.XtraEditors
             UpdateDisplayText()
         End Sub
 
+        ''' <summary>Makes the text read-only (as the text editor styles do) without making the editor read-only.</summary>
+        Protected Sub SetTextReadOnly(ByVal bReadOnly As Boolean)
+            Dim bWas = _applying
+            _applying = True
+            Try
+                MyBase.ReadOnly = bReadOnly
+            Finally
+                _applying = bWas
+            End Try
+        End Sub
+
         Public Overridable Function DoValidate() As Boolean
             Dim e As New CancelEventArgs
             OnValidating(e)
@@ -317,17 +328,30 @@ Namespace DevExpress.XtraEditors
         End Sub
     End Class
 
+    ''' <summary>The buttons of a ButtonEdit. Mono does not paint controls inside a TextBox, so the strip stands
+    ''' over the editor's right end as a sibling in the editor's parent (inside it only in table and flow layouts).</summary>
+    Public Class EditButtonStrip
+        Inherits FlowLayoutPanel
+        Public Sub New()
+            AutoSize = False
+            WrapContents = False
+            Margin = New Padding(0)
+            Padding = New Padding(0)
+            FlowDirection = FlowDirection.LeftToRight
+            TabStop = False
+        End Sub
+    End Class
+
     ''' <summary>A text editor with buttons at its right; a click raises ButtonClick.</summary>
     Public Class ButtonEdit
         Inherits TextEdit
-        Private ReadOnly _buttonHost As New FlowLayoutPanel With {.Dock = DockStyle.Right, .AutoSize = True, .AutoSizeMode = AutoSizeMode.GrowAndShrink, .WrapContents = False, .Margin = New Padding(0), .Padding = New Padding(0), .FlowDirection = FlowDirection.LeftToRight}
+        Private ReadOnly _buttonHost As New EditButtonStrip
         Private _buildingButtons As Boolean
         Public Event ButtonClick As ButtonPressedEventHandler
         Public Event ButtonPressed As ButtonPressedEventHandler
 
         Public Sub New()
             MyBase.New()
-            Controls.Add(_buttonHost)
             BuildButtons()
         End Sub
 
@@ -345,7 +369,7 @@ Namespace DevExpress.XtraEditors
             MyBase.ApplyProperties()
             If _buttonHost IsNot Nothing Then BuildButtons()
             If Properties.TextEditStyle <> TextEditStyles.Standard AndAlso Not Properties.ReadOnly Then
-                MyBase.ReadOnly = True
+                SetTextReadOnly(True)
                 If Not Properties.Appearance.Options.UseBackColor Then BackColor = SystemColors.Window
             End If
         End Sub
@@ -361,10 +385,11 @@ Namespace DevExpress.XtraEditors
                 _buttonHost.Controls.Clear()
                 For Each eb In Properties.Buttons
                     If Not eb.Visible Then Continue For
-                    Dim b As New Button With {.Text = eb.GlyphText(), .Image = eb.Image, .Enabled = eb.Enabled AndAlso Enabled, .TabStop = False,
+                    Dim b As New Button With {.Text = eb.GlyphText(), .Image = eb.Image, .Enabled = eb.Enabled, .TabStop = False,
                                               .FlatStyle = FlatStyle.Flat, .Margin = New Padding(0), .Padding = New Padding(0),
-                                              .Width = If(eb.Width > 0, eb.Width, If(eb.Caption <> "", TextRenderer.MeasureText(eb.Caption, Font).Width + 8, 18)),
-                                              .Height = Math.Max(12, ClientSize.Height), .Font = New Font(Font.FontFamily, 6.75!), .Tag = eb, .Cursor = Cursors.Default}
+                                              .Width = If(eb.Width > 0, eb.Width, If(eb.Caption <> "", TextRenderer.MeasureText(eb.Caption, Font).Width + 8, 17)),
+                                              .Height = ButtonHeight(), .Font = New Font(FontFamily.GenericSansSerif, 6.0!), .Tag = eb, .Cursor = Cursors.Default,
+                                              .BackColor = SystemColors.Control}
                     b.FlatAppearance.BorderSize = 0
                     AddHandler b.Click, Sub(s, ev) PerformButtonClick(CType(CType(s, Button).Tag, EditorButton))
                     _buttonHost.Controls.Add(b)
@@ -373,19 +398,77 @@ Namespace DevExpress.XtraEditors
             Finally
                 _buildingButtons = False
             End Try
+            PlaceButtons()
+        End Sub
+
+        Private Function ButtonHeight() As Integer
+            Return Math.Max(10, Height - If(BorderStyle = BorderStyle.None, 0, 4))
+        End Function
+
+        ''' <summary>Puts the strip over the right end of the editor.</summary>
+        Private Sub PlaceButtons()
+            If _buttonHost Is Nothing Then Exit Sub
+            Dim iWidth = _buttonHost.Controls.Cast(Of Control).Sum(Function(c) c.Width)
+            Dim iInset = If(BorderStyle = BorderStyle.None, 0, 2)
+            For Each c As Control In _buttonHost.Controls
+                c.Height = ButtonHeight()
+            Next
+            Dim host = _buttonHost.Parent
+            If host Is Nothing Then Exit Sub
+            If host Is Me Then
+                _buttonHost.Bounds = New Rectangle(ClientSize.Width - iWidth, 0, iWidth, ClientSize.Height)
+            Else
+                _buttonHost.Bounds = New Rectangle(Right - iWidth - iInset, Top + iInset, iWidth, ButtonHeight())
+                _buttonHost.Visible = Visible AndAlso iWidth > 0
+                _buttonHost.Enabled = Enabled AndAlso Not Properties.ReadOnly
+                _buttonHost.BringToFront()
+            End If
+        End Sub
+
+        Protected Overrides Sub OnParentChanged(e As EventArgs)
+            MyBase.OnParentChanged(e)
+            If _buttonHost Is Nothing Then Exit Sub
+            If _buttonHost.Parent IsNot Nothing Then _buttonHost.Parent.Controls.Remove(_buttonHost)
+            If Parent Is Nothing Then Exit Sub
+            If TypeOf Parent Is TableLayoutPanel OrElse TypeOf Parent Is FlowLayoutPanel Then
+                Controls.Add(_buttonHost)
+            Else
+                Parent.Controls.Add(_buttonHost)
+            End If
+            PlaceButtons()
+        End Sub
+
+        Protected Overrides Sub OnLocationChanged(e As EventArgs)
+            MyBase.OnLocationChanged(e)
+            PlaceButtons()
         End Sub
 
         Protected Overrides Sub OnResize(e As EventArgs)
             MyBase.OnResize(e)
-            If _buttonHost Is Nothing Then Exit Sub
-            For Each c As Control In _buttonHost.Controls
-                c.Height = Math.Max(12, ClientSize.Height)
-            Next
+            PlaceButtons()
+        End Sub
+
+        Protected Overrides Sub OnVisibleChanged(e As EventArgs)
+            MyBase.OnVisibleChanged(e)
+            PlaceButtons()
         End Sub
 
         Protected Overrides Sub OnEnabledChanged(e As EventArgs)
             MyBase.OnEnabledChanged(e)
-            If _buttonHost IsNot Nothing Then BuildButtons()
+            PlaceButtons()
+        End Sub
+
+        Protected Overrides Sub OnReadOnlyChanged(e As EventArgs)
+            MyBase.OnReadOnlyChanged(e)
+            PlaceButtons()
+        End Sub
+
+        Protected Overrides Sub Dispose(disposing As Boolean)
+            If disposing AndAlso _buttonHost IsNot Nothing Then
+                If _buttonHost.Parent IsNot Nothing AndAlso _buttonHost.Parent IsNot Me Then _buttonHost.Parent.Controls.Remove(_buttonHost)
+                _buttonHost.Dispose()
+            End If
+            MyBase.Dispose(disposing)
         End Sub
 
         ''' <summary>Does what a click on the button does.</summary>
@@ -956,7 +1039,7 @@ Namespace DevExpress.XtraEditors
 
         Protected Overrides Sub ApplyProperties()
             MyBase.ApplyProperties()
-            If Not Properties.ReadOnly Then MyBase.ReadOnly = True
+            If Not Properties.ReadOnly Then SetTextReadOnly(True)
         End Sub
 
         Protected Overrides Function CreatePopupControl() As Control
@@ -1141,8 +1224,23 @@ Namespace DevExpress.XtraEditors
             AutoCheck = bAuto
         End Sub
 
+        Private _lastState As CheckState = CheckState.Unchecked
+
+        Protected Overrides Sub OnCheckedChanged(e As EventArgs)
+            MyBase.OnCheckedChanged(e)
+            AfterStateChange()
+        End Sub
+
         Protected Overrides Sub OnCheckStateChanged(e As EventArgs)
             MyBase.OnCheckStateChanged(e)
+            AfterStateChange()
+        End Sub
+
+        ''' <summary>Unchecks the sibling radio edits and raises EditValueChanged, once per change of state
+        ''' (Mono raises only CheckedChanged for some changes, Windows both).</summary>
+        Private Sub AfterStateChange()
+            If CheckState = _lastState Then Exit Sub
+            _lastState = CheckState
             If IsRadio AndAlso Checked AndAlso Parent IsNot Nothing Then
                 For Each c As Control In Parent.Controls
                     Dim ce = TryCast(c, CheckEdit)

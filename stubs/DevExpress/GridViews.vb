@@ -965,7 +965,6 @@ Namespace DevExpress.XtraGrid.Views.Base
                 BuildGridColumns()
             End If
             ApplySortInfo()
-            _focusedRow = GridControl.InvalidRowHandle
             SetFocusedRowInternal(If(RowCount > 0, 0, GridControl.InvalidRowHandle))
             If _focusedColumn Is Nothing Then SetFocusedColumnInternal(VisibleColumns.FirstOrDefault())
             MoveGridCurrent()
@@ -1020,6 +1019,14 @@ Namespace DevExpress.XtraGrid.Views.Base
                 Dim lst = GetList()
                 Dim bEditable = _optionsBehavior.Editable AndAlso Not _optionsBehavior.ReadOnly
                 g.SuspendLayout()
+                ' Mono's DataGridView fails clearing columns while a cell is current on bound rows,
+                ' so the rows are unbound while the columns are rebuilt.
+                Dim oSource = g.DataSource
+                Try
+                    g.CurrentCell = Nothing
+                Catch
+                End Try
+                g.DataSource = Nothing
                 g.Columns.Clear()
                 For Each col In VisibleColumns
                     Dim t = GetColumnType(col)
@@ -1069,6 +1076,7 @@ Namespace DevExpress.XtraGrid.Views.Base
                     g.Columns.Add(dgc)
                 Next
                 ApplyViewOptions(g)
+                g.DataSource = oSource
                 g.ResumeLayout()
             Finally
                 _syncing -= 1
@@ -1176,6 +1184,74 @@ Namespace DevExpress.XtraGrid.Views.Base
                 Next
             End Using
         End Sub
+        ''' <summary>The rows the view shows (the grid's list, e.g. the DataView of a table).</summary>
+        Public ReadOnly Property DataSource As Object
+            Get
+                Return GetList()
+            End Get
+        End Property
+
+        ''' <summary>Writes the rows shown as an HTML table.</summary>
+        Public Sub ExportToHtml(ByVal stream As IO.Stream)
+            Dim cols = VisibleColumns
+            Dim sw As New IO.StreamWriter(stream, New Text.UTF8Encoding(False), 4096, True)
+            sw.WriteLine("<html><body><table border=""1"">")
+            sw.WriteLine("<tr>" & String.Concat(cols.Select(Function(c) "<th>" & Net.WebUtility.HtmlEncode(c.GetCaption) & "</th>")) & "</tr>")
+            For i = 0 To RowCount - 1
+                Dim iRow = i
+                sw.WriteLine("<tr>" & String.Concat(cols.Select(Function(c) "<td>" & Net.WebUtility.HtmlEncode(GetRowCellDisplayText(iRow, c)) & "</td>")) & "</tr>")
+            Next
+            sw.WriteLine("</table></body></html>")
+            sw.Flush()
+        End Sub
+        Public Sub ExportToHtml(ByVal sFilePath As String)
+            Using fs As New IO.FileStream(sFilePath, IO.FileMode.Create)
+                ExportToHtml(fs)
+            End Using
+        End Sub
+
+        ''' <summary>Writes the rows shown as an RTF table.</summary>
+        Public Sub ExportToRtf(ByVal stream As IO.Stream)
+            Dim cols = VisibleColumns
+            Dim sb As New Text.StringBuilder("{\rtf1\ansi ")
+            Dim rowText = Function(cells As IEnumerable(Of String)) As String
+                              Dim sRow As New Text.StringBuilder("\trowd")
+                              For k = 1 To cols.Count
+                                  sRow.Append("\cellx" & (k * 2000))
+                              Next
+                              For Each c In cells
+                                  sRow.Append(" " & RtfEscape(c) & "\cell")
+                              Next
+                              Return sRow.Append("\row ").ToString()
+                          End Function
+            sb.Append(rowText(cols.Select(Function(c) c.GetCaption)))
+            For i = 0 To RowCount - 1
+                Dim iRow = i
+                sb.Append(rowText(cols.Select(Function(c) GetRowCellDisplayText(iRow, c))))
+            Next
+            sb.Append("}")
+            Dim bytes = Text.Encoding.ASCII.GetBytes(sb.ToString())
+            stream.Write(bytes, 0, bytes.Length)
+        End Sub
+        Private Shared Function RtfEscape(ByVal s As String) As String
+            Dim sb As New Text.StringBuilder
+            For Each ch In If(s, "")
+                If ch = "\"c OrElse ch = "{"c OrElse ch = "}"c Then
+                    sb.Append("\" & ch)
+                ElseIf AscW(ch) > 127 Then
+                    sb.Append("\u" & AscW(ch).ToString() & "?")
+                Else
+                    sb.Append(ch)
+                End If
+            Next
+            Return sb.ToString()
+        End Function
+
+        ''' <summary>PDF rendering is not part of this stand-in: writes the rows as an RTF table instead.</summary>
+        Public Sub ExportToPdf(ByVal stream As IO.Stream)
+            ExportToRtf(stream)
+        End Sub
+
         Public Sub ExportToXlsx(ByVal sFilePath As String)
             ExportToCsv(sFilePath)
         End Sub
@@ -1223,7 +1299,7 @@ Namespace DevExpress.XtraGrid.Views.Base
         End Sub
 
         Private Sub Grid_CellValueChanged(sender As Object, e As DataGridViewCellEventArgs)
-            If _syncing > 0 OrElse e.RowIndex < 0 Then Exit Sub
+            If _syncing > 0 OrElse e.RowIndex < 0 OrElse Not _inEdit Then Exit Sub
             Dim col = ColumnOfGridColumn(e.ColumnIndex)
             If col Is Nothing Then Exit Sub
             _expressionCache.Clear()
@@ -1239,16 +1315,26 @@ Namespace DevExpress.XtraGrid.Views.Base
                 End If
             Else
                 v = GetRowCellValue(e.RowIndex, col)
+                If Object.Equals(v, _editStartValue) Then Exit Sub
+                _editStartValue = v
             End If
             col.ColumnEdit?.RaiseEditValueChanged(Me)
             RaiseEvent CellValueChanged(Me, New CellValueChangedEventArgs(e.RowIndex, col, v))
         End Sub
 
+        Private _inEdit As Boolean
+
         Private Sub Grid_CellBeginEdit(sender As Object, e As DataGridViewCellCancelEventArgs)
             Dim ce As New CancelEventArgs
             RaiseEvent ShowingEditor(Me, ce)
-            If ce.Cancel Then e.Cancel = True
+            If ce.Cancel Then
+                e.Cancel = True
+            Else
+                _inEdit = True
+                _editStartValue = GetRowCellValue(e.RowIndex, ColumnOfGridColumn(e.ColumnIndex))
+            End If
         End Sub
+        Private _editStartValue As Object
 
         Private Sub Grid_EditingControlShowing(sender As Object, e As DataGridViewEditingControlShowingEventArgs)
             Dim col = ColumnOfGridColumn(InnerGrid.CurrentCell.ColumnIndex)
@@ -1275,6 +1361,7 @@ Namespace DevExpress.XtraGrid.Views.Base
         End Sub
 
         Private Sub Grid_CellEndEdit(sender As Object, e As DataGridViewCellEventArgs)
+            _inEdit = False
             RaiseEvent HiddenEditor(Me, EventArgs.Empty)
         End Sub
 

@@ -1,7 +1,12 @@
 ' Stand-in for SQL Server and the MS Access engine on SQLite (Mono.Data.Sqlite): not a database server.
 ' This module holds every rewrite from the project's T-SQL / Access SQL to SQLite, each small and
-' named here, and nothing else: masking of literals, splitting of batches, the rewrites of one
-' statement and the date forms they share.
+' named here, and nothing else: masking of literals (N'..', [dbo]., Access #dates#, date literal
+' forms), splitting of batches without semicolons, and the rewrites of one statement (TOP, ISNULL,
+' @@IDENTITY/SCOPE_IDENTITY, @@ROWCOUNT, DATEADD/DATEDIFF/DATEPART parts, LEFT/RIGHT, CONVERT/CAST,
+' + beside text, NOLOCK hints, DELETE without FROM, UPDATE/DELETE .. FROM .. JOIN, (SELECT) UNION
+' (SELECT), CREATE TABLE identity keys, (MAX) and case-insensitive text; bit and datetime stay, as
+' Mono.Data.Sqlite reads them as Boolean and DateTime). The functions SQLite lacks
+' (GETDATE, Now, DATEADD, LEN, LIKE with [..] classes, ...) are in StandInFunctions.
 Imports System.Globalization
 Imports System.Text
 Imports System.Text.RegularExpressions
@@ -128,9 +133,14 @@ Friend Module SqlRewrites
         Return mskReturn
     End Function
 
+    ''' <summary>The same name (any case) or the same literal gets the same mark, so rewrites can compare them.</summary>
     Private Sub AppendMark(ByVal mskSQL As MaskedSql, ByVal sbText As StringBuilder, ByVal cMark As Char, ByVal sOriginal As String)
-        sbText.Append(" "c).Append(cMark).Append(mskSQL.Literals.Count).Append(cMark).Append(" "c)
-        mskSQL.Literals.Add(sOriginal)
+        Dim iIndex As Integer = mskSQL.Literals.FindIndex(Function(sKnown) String.Equals(sKnown, sOriginal, If(cMark = IDENT_MARK, StringComparison.OrdinalIgnoreCase, StringComparison.Ordinal)))
+        If iIndex < 0 Then
+            iIndex = mskSQL.Literals.Count
+            mskSQL.Literals.Add(sOriginal)
+        End If
+        sbText.Append(" "c).Append(cMark).Append(iIndex).Append(cMark).Append(" "c)
     End Sub
 
     Friend Function Unmask(ByVal sText As String, ByVal mskSQL As MaskedSql) As String
@@ -260,6 +270,9 @@ Friend Module SqlRewrites
         sText = Regex.Replace(sText, "\b(DATEADD|DATEDIFF|DATEPART|DATENAME)\s*\(\s*(\w+)\s*,", "$1('$2',", RX_OPT)
         ' LEFT( and RIGHT( are join words in SQLite.
         sText = Regex.Replace(sText, "\b(LEFT|RIGHT)\s*\((?!\s*SELECT\b)", "T_$1(", RX_OPT)
+        ' UPDATE t SET .. FROM t INNER JOIN .. and DELETE t FROM t JOIN ..: SQLite's own forms.
+        sText = RewriteUpdateFrom(sText)
+        sText = RewriteDeleteFrom(sText)
         ' DELETE [Table] WHERE .. : SQLite needs FROM.
         sText = Regex.Replace(sText, "^\s*DELETE\s+(?!FROM\b)", "DELETE FROM ", RX_OPT)
         ' Transaction words.
@@ -329,6 +342,129 @@ Friend Module SqlRewrites
             If sNew IsNot Nothing Then sText = sText.Substring(0, mtcCall.Index) & sNew & sText.Substring(iClose + 1)
         Loop
         Return sText
+    End Function
+
+    ''' <summary>Position of the first word matching sPattern at paren depth 0 from iStart, or -1; iLength gets its length.</summary>
+    Private Function FindTopLevel(ByVal sText As String, ByVal sPattern As String, ByVal iStart As Integer, Optional ByRef iLength As Integer = 0) As Integer
+        Dim rgxWord As New Regex("\G(?:" & sPattern & ")(?![\w@#$])", RX_OPT)
+        Dim rgxMark As New Regex("\G(?:" & sPattern & ")", RX_OPT)
+        Dim iDepth As Integer = 0
+        For i As Integer = 0 To sText.Length - 1
+            If sText(i) = "("c Then
+                iDepth += 1
+            ElseIf sText(i) = ")"c Then
+                iDepth -= 1
+            ElseIf iDepth = 0 AndAlso i >= iStart AndAlso Not (Char.IsLetter(sText(i)) AndAlso i > 0 AndAlso IsWordChar(sText(i - 1))) Then
+                ' Words must stand alone; a mark such as "," need not.
+                Dim mtcWord As Match = If(Char.IsLetter(sText(i)), rgxWord, rgxMark).Match(sText, i)
+                If mtcWord.Success Then
+                    iLength = mtcWord.Length
+                    Return i
+                End If
+            End If
+        Next
+        Return -1
+    End Function
+
+    ''' <summary>One table source of a FROM clause: the first (no join word), or a join's source and ON condition.</summary>
+    Private Class TableSource
+        Public Source As String
+        Public Condition As String
+        Public JoinWord As String
+    End Class
+
+    Private Function SplitSources(ByVal sFrom As String) As List(Of TableSource)
+        Dim lstSources As New List(Of TableSource)
+        Dim sJoinWords As String = "(?:INNER\s+|LEFT\s+(?:OUTER\s+)?|RIGHT\s+(?:OUTER\s+)?|FULL\s+(?:OUTER\s+)?|CROSS\s+)?JOIN"
+        Dim iLength As Integer
+        Dim iJoin As Integer = FindTopLevel(sFrom, sJoinWords, 0, iLength)
+        lstSources.Add(New TableSource With {.Source = If(iJoin < 0, sFrom, sFrom.Substring(0, iJoin)).Trim(), .JoinWord = ""})
+        Do While iJoin >= 0
+            Dim sWord As String = sFrom.Substring(iJoin, iLength)
+            Dim iNext As Integer = FindTopLevel(sFrom, sJoinWords, iJoin + iLength, iLength)
+            Dim sPart As String = If(iNext < 0, sFrom.Substring(iJoin + sWord.Length), sFrom.Substring(iJoin + sWord.Length, iNext - iJoin - sWord.Length))
+            Dim iOn As Integer = FindTopLevel(sPart, "ON", 0)
+            lstSources.Add(New TableSource With {.JoinWord = Regex.Replace(sWord.ToUpperInvariant(), "\s+", " "),
+                                                 .Source = If(iOn < 0, sPart, sPart.Substring(0, iOn)).Trim(),
+                                                 .Condition = If(iOn < 0, Nothing, sPart.Substring(iOn + 2).Trim())})
+            iJoin = iNext
+        Loop
+        Return lstSources
+    End Function
+
+    ''' <summary>The table name and the alias (the name when none) of a table source.</summary>
+    Private Sub SourceNames(ByVal sSource As String, ByRef sName As String, ByRef sAlias As String)
+        Dim sParts() As String = Regex.Split(sSource.Trim(), "\s+(?:AS\s+)?", RX_OPT)
+        sName = sParts(0)
+        sAlias = sParts(sParts.Length - 1)
+    End Sub
+
+    ''' <summary>
+    ''' UPDATE t SET t.a = .. FROM t INNER JOIN x ON c WHERE w becomes UPDATE t SET a = .. FROM x
+    ''' WHERE (c) AND (w): SQLite names the target once and lets no ON refer to it. Inner joins only.
+    ''' </summary>
+    Private Function RewriteUpdateFrom(ByVal sText As String) As String
+        Dim mtcUpdate As Match = Regex.Match(sText, "^\s*UPDATE\s+(\S+)\s+SET\b", RX_OPT)
+        If Not mtcUpdate.Success Then Return sText
+        Dim iFrom As Integer = FindTopLevel(sText, "FROM", mtcUpdate.Length)
+        If iFrom < 0 Then Return sText
+        Dim iWhere As Integer = FindTopLevel(sText, "WHERE", iFrom)
+        Dim sSets As String = sText.Substring(mtcUpdate.Length, iFrom - mtcUpdate.Length)
+        Dim sFrom As String = If(iWhere < 0, sText.Substring(iFrom + 4), sText.Substring(iFrom + 4, iWhere - iFrom - 4))
+        Dim lstConditions As New List(Of String)
+
+        Dim sTarget As String = mtcUpdate.Groups(1).Value
+        Dim sTable As String = sTarget
+        Dim sTargetAlias As String = sTarget
+        Dim bFound As Boolean = False
+        Dim lstOthers As New List(Of String)
+        For Each typSource As TableSource In SplitSources(sFrom)
+            If typSource.JoinWord <> "" AndAlso typSource.JoinWord <> "JOIN" AndAlso typSource.JoinWord <> "INNER JOIN" Then Return sText
+            Dim sName As String = "", sAlias As String = ""
+            SourceNames(typSource.Source, sName, sAlias)
+            If Not bFound AndAlso sAlias.Equals(sTarget, StringComparison.OrdinalIgnoreCase) Then
+                bFound = True
+                sTable = sName
+                sTargetAlias = sAlias
+            Else
+                lstOthers.Add(typSource.Source)
+            End If
+            If typSource.Condition IsNot Nothing Then lstConditions.Add(typSource.Condition)
+        Next
+        If Not bFound Then Return sText
+        If iWhere >= 0 Then lstConditions.Add(sText.Substring(iWhere + 5))
+
+        ' The target's columns are named bare on the left of each assignment.
+        Dim sbSets As New StringBuilder
+        Dim iSetStart As Integer = 0
+        Dim iComma As Integer
+        Do
+            iComma = FindTopLevel(sSets, ",", iSetStart)
+            Dim sSet As String = If(iComma < 0, sSets.Substring(iSetStart), sSets.Substring(iSetStart, iComma - iSetStart))
+            sbSets.Append(Regex.Replace(sSet, "^\s*(\x02\d+\x02|\w+)\s*\.\s*(?=(\x02\d+\x02|\w+)\s*=)", " ")).Append(If(iComma < 0, "", ","))
+            iSetStart = iComma + 1
+        Loop While iComma >= 0
+
+        Return "UPDATE " & sTable & If(sTargetAlias.Equals(sTable, StringComparison.OrdinalIgnoreCase), "", " AS " & sTargetAlias) &
+               " SET " & sbSets.ToString() &
+               If(lstOthers.Count = 0, "", " FROM " & String.Join(", ", lstOthers)) &
+               If(lstConditions.Count = 0, "", " WHERE (" & String.Join(") AND (", lstConditions) & ")")
+    End Function
+
+    ''' <summary>DELETE t FROM t JOIN .. WHERE w becomes DELETE FROM t WHERE rowid IN (SELECT t.rowid FROM t JOIN .. WHERE w).</summary>
+    Private Function RewriteDeleteFrom(ByVal sText As String) As String
+        Dim mtcDelete As Match = Regex.Match(sText, "^\s*DELETE\s+(?!FROM\b)(\S+)\s+FROM\b", RX_OPT)
+        If Not mtcDelete.Success Then Return sText
+        Dim sTarget As String = mtcDelete.Groups(1).Value
+        Dim sRest As String = sText.Substring(mtcDelete.Length)
+        Dim iWhere As Integer = FindTopLevel(sRest, "WHERE", 0)
+        Dim sTable As String = sTarget
+        For Each typSource As TableSource In SplitSources(If(iWhere < 0, sRest, sRest.Substring(0, iWhere)))
+            Dim sName As String = "", sAlias As String = ""
+            SourceNames(typSource.Source, sName, sAlias)
+            If sAlias.Equals(sTarget, StringComparison.OrdinalIgnoreCase) Then sTable = sName
+        Next
+        Return "DELETE FROM " & sTable & " WHERE rowid IN (SELECT " & sTarget & ".rowid FROM " & sRest & ")"
     End Function
 
     Private Function RewriteBracketedCompound(ByVal sText As String) As String

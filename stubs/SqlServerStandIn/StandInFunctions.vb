@@ -20,6 +20,21 @@ Friend Module StandInFunctions
         Next
     End Sub
 
+    ''' <summary>A failure inside a function becomes an SQLite error of the statement (returned, not thrown through SQLite).</summary>
+    Public MustInherit Class StandInFunction
+        Inherits SqliteFunction
+
+        Public NotOverridable Overrides Function Invoke(args() As Object) As Object
+            Try
+                Return Compute(args)
+            Catch ex As Exception
+                Return ex
+            End Try
+        End Function
+
+        Protected MustOverride Function Compute(args() As Object) As Object
+    End Class
+
     Private Function ArgDate(ByVal oValue As Object, ByRef dtValue As DateTime) As Boolean
         Return SqlRewrites.ToDate(oValue, dtValue)
     End Function
@@ -44,8 +59,8 @@ Friend Module StandInFunctions
 
     <SqliteFunction(Name:="GETDATE", Arguments:=0, FuncType:=FunctionType.Scalar)>
     Public Class FnGetDate
-        Inherits SqliteFunction
-        Public Overrides Function Invoke(args() As Object) As Object
+        Inherits StandInFunction
+        Protected Overrides Function Compute(args() As Object) As Object
             Return SqlRewrites.DateText(DateTime.Now)
         End Function
     End Class
@@ -53,16 +68,16 @@ Friend Module StandInFunctions
     ''' <summary>Access's Now().</summary>
     <SqliteFunction(Name:="NOW", Arguments:=0, FuncType:=FunctionType.Scalar)>
     Public Class FnNow
-        Inherits SqliteFunction
-        Public Overrides Function Invoke(args() As Object) As Object
+        Inherits StandInFunction
+        Protected Overrides Function Compute(args() As Object) As Object
             Return SqlRewrites.DateText(DateTime.Now)
         End Function
     End Class
 
     <SqliteFunction(Name:="DATEADD", Arguments:=3, FuncType:=FunctionType.Scalar)>
     Public Class FnDateAdd
-        Inherits SqliteFunction
-        Public Overrides Function Invoke(args() As Object) As Object
+        Inherits StandInFunction
+        Protected Overrides Function Compute(args() As Object) As Object
             Dim dtValue As DateTime
             If args(1) Is DBNull.Value OrElse Not ArgDate(args(2), dtValue) Then Return DBNull.Value
             Dim dNumber As Double = Convert.ToDouble(args(1), CultureInfo.InvariantCulture)
@@ -85,8 +100,8 @@ Friend Module StandInFunctions
     ''' <summary>Counts the boundaries of the part crossed from the second to the third argument, as SQL Server does.</summary>
     <SqliteFunction(Name:="DATEDIFF", Arguments:=3, FuncType:=FunctionType.Scalar)>
     Public Class FnDateDiff
-        Inherits SqliteFunction
-        Public Overrides Function Invoke(args() As Object) As Object
+        Inherits StandInFunction
+        Protected Overrides Function Compute(args() As Object) As Object
             Dim dtFrom, dtTo As DateTime
             If Not ArgDate(args(1), dtFrom) OrElse Not ArgDate(args(2), dtTo) Then Return DBNull.Value
             Select Case PartName(args(0))
@@ -105,8 +120,8 @@ Friend Module StandInFunctions
 
     <SqliteFunction(Name:="DATEPART", Arguments:=2, FuncType:=FunctionType.Scalar)>
     Public Class FnDatePart
-        Inherits SqliteFunction
-        Public Overrides Function Invoke(args() As Object) As Object
+        Inherits StandInFunction
+        Protected Overrides Function Compute(args() As Object) As Object
             Dim dtValue As DateTime
             If Not ArgDate(args(1), dtValue) Then Return DBNull.Value
             Select Case PartName(args(0))
@@ -127,8 +142,8 @@ Friend Module StandInFunctions
 
     <SqliteFunction(Name:="YEAR", Arguments:=1, FuncType:=FunctionType.Scalar)>
     Public Class FnYear
-        Inherits SqliteFunction
-        Public Overrides Function Invoke(args() As Object) As Object
+        Inherits StandInFunction
+        Protected Overrides Function Compute(args() As Object) As Object
             Dim dtValue As DateTime
             Return If(ArgDate(args(0), dtValue), CObj(CLng(dtValue.Year)), DBNull.Value)
         End Function
@@ -136,8 +151,8 @@ Friend Module StandInFunctions
 
     <SqliteFunction(Name:="MONTH", Arguments:=1, FuncType:=FunctionType.Scalar)>
     Public Class FnMonth
-        Inherits SqliteFunction
-        Public Overrides Function Invoke(args() As Object) As Object
+        Inherits StandInFunction
+        Protected Overrides Function Compute(args() As Object) As Object
             Dim dtValue As DateTime
             Return If(ArgDate(args(0), dtValue), CObj(CLng(dtValue.Month)), DBNull.Value)
         End Function
@@ -145,8 +160,8 @@ Friend Module StandInFunctions
 
     <SqliteFunction(Name:="DAY", Arguments:=1, FuncType:=FunctionType.Scalar)>
     Public Class FnDay
-        Inherits SqliteFunction
-        Public Overrides Function Invoke(args() As Object) As Object
+        Inherits StandInFunction
+        Protected Overrides Function Compute(args() As Object) As Object
             Dim dtValue As DateTime
             Return If(ArgDate(args(0), dtValue), CObj(CLng(dtValue.Day)), DBNull.Value)
         End Function
@@ -155,8 +170,8 @@ Friend Module StandInFunctions
     ''' <summary>LEN ignores trailing spaces, as in SQL Server.</summary>
     <SqliteFunction(Name:="LEN", Arguments:=1, FuncType:=FunctionType.Scalar)>
     Public Class FnLen
-        Inherits SqliteFunction
-        Public Overrides Function Invoke(args() As Object) As Object
+        Inherits StandInFunction
+        Protected Overrides Function Compute(args() As Object) As Object
             If args(0) Is DBNull.Value Then Return DBNull.Value
             Return CLng(Convert.ToString(args(0), CultureInfo.InvariantCulture).TrimEnd(" "c).Length)
         End Function
@@ -165,8 +180,8 @@ Friend Module StandInFunctions
     ''' <summary>CHARINDEX(find, text[, start]): 1-based position, 0 when absent; case-insensitive like the default collation.</summary>
     <SqliteFunction(Name:="CHARINDEX", Arguments:=-1, FuncType:=FunctionType.Scalar)>
     Public Class FnCharIndex
-        Inherits SqliteFunction
-        Public Overrides Function Invoke(args() As Object) As Object
+        Inherits StandInFunction
+        Protected Overrides Function Compute(args() As Object) As Object
             If args.Length < 2 OrElse args(0) Is DBNull.Value OrElse args(1) Is DBNull.Value Then Return DBNull.Value
             Dim iStart As Integer = If(args.Length > 2, Math.Max(1, Convert.ToInt32(args(2))), 1)
             Dim sText As String = Convert.ToString(args(1), CultureInfo.InvariantCulture)
@@ -177,8 +192,8 @@ Friend Module StandInFunctions
 
     <SqliteFunction(Name:="T_LEFT", Arguments:=2, FuncType:=FunctionType.Scalar)>
     Public Class FnLeft
-        Inherits SqliteFunction
-        Public Overrides Function Invoke(args() As Object) As Object
+        Inherits StandInFunction
+        Protected Overrides Function Compute(args() As Object) As Object
             If args(0) Is DBNull.Value OrElse args(1) Is DBNull.Value Then Return DBNull.Value
             Dim sText As String = Convert.ToString(args(0), CultureInfo.InvariantCulture)
             Return sText.Substring(0, Math.Max(0, Math.Min(sText.Length, Convert.ToInt32(args(1)))))
@@ -187,8 +202,8 @@ Friend Module StandInFunctions
 
     <SqliteFunction(Name:="T_RIGHT", Arguments:=2, FuncType:=FunctionType.Scalar)>
     Public Class FnRight
-        Inherits SqliteFunction
-        Public Overrides Function Invoke(args() As Object) As Object
+        Inherits StandInFunction
+        Protected Overrides Function Compute(args() As Object) As Object
             If args(0) Is DBNull.Value OrElse args(1) Is DBNull.Value Then Return DBNull.Value
             Dim sText As String = Convert.ToString(args(0), CultureInfo.InvariantCulture)
             Dim iLength As Integer = Math.Max(0, Math.Min(sText.Length, Convert.ToInt32(args(1))))
@@ -199,8 +214,8 @@ Friend Module StandInFunctions
     ''' <summary>CAST(x AS DATE): the date as yyyy-MM-dd.</summary>
     <SqliteFunction(Name:="T_DATE", Arguments:=1, FuncType:=FunctionType.Scalar)>
     Public Class FnDate
-        Inherits SqliteFunction
-        Public Overrides Function Invoke(args() As Object) As Object
+        Inherits StandInFunction
+        Protected Overrides Function Compute(args() As Object) As Object
             Dim dtValue As DateTime
             Return If(ArgDate(args(0), dtValue), CObj(dtValue.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture)), DBNull.Value)
         End Function
@@ -209,8 +224,8 @@ Friend Module StandInFunctions
     ''' <summary>CAST(x AS DATETIME): the stored date form.</summary>
     <SqliteFunction(Name:="T_DATETIME", Arguments:=1, FuncType:=FunctionType.Scalar)>
     Public Class FnDateTime
-        Inherits SqliteFunction
-        Public Overrides Function Invoke(args() As Object) As Object
+        Inherits StandInFunction
+        Protected Overrides Function Compute(args() As Object) As Object
             Dim dtValue As DateTime
             Return If(ArgDate(args(0), dtValue), CObj(SqlRewrites.DateText(dtValue)), DBNull.Value)
         End Function
@@ -218,8 +233,8 @@ Friend Module StandInFunctions
 
     <SqliteFunction(Name:="NEWID", Arguments:=0, FuncType:=FunctionType.Scalar)>
     Public Class FnNewId
-        Inherits SqliteFunction
-        Public Overrides Function Invoke(args() As Object) As Object
+        Inherits StandInFunction
+        Protected Overrides Function Compute(args() As Object) As Object
             Return Guid.NewGuid().ToString().ToUpperInvariant()
         End Function
     End Class
@@ -227,8 +242,8 @@ Friend Module StandInFunctions
     ''' <summary>SERVERPROPERTY: the stand-in is no SQL Server, so every property is NULL (unknown).</summary>
     <SqliteFunction(Name:="SERVERPROPERTY", Arguments:=1, FuncType:=FunctionType.Scalar)>
     Public Class FnServerProperty
-        Inherits SqliteFunction
-        Public Overrides Function Invoke(args() As Object) As Object
+        Inherits StandInFunction
+        Protected Overrides Function Compute(args() As Object) As Object
             Return DBNull.Value
         End Function
     End Class
@@ -239,11 +254,11 @@ Friend Module StandInFunctions
     ''' </summary>
     <SqliteFunction(Name:="LIKE", Arguments:=2, FuncType:=FunctionType.Scalar)>
     Public Class FnLike
-        Inherits SqliteFunction
+        Inherits StandInFunction
 
         Private Shared ReadOnly _dicPatterns As New ConcurrentDictionary(Of String, Regex)
 
-        Public Overrides Function Invoke(args() As Object) As Object
+        Protected Overrides Function Compute(args() As Object) As Object
             If args(0) Is DBNull.Value OrElse args(1) Is DBNull.Value Then Return DBNull.Value
             Dim rgxPattern As Regex = _dicPatterns.GetOrAdd(Convert.ToString(args(0), CultureInfo.InvariantCulture), AddressOf ToRegex)
             Return If(rgxPattern.IsMatch(Convert.ToString(args(1), CultureInfo.InvariantCulture)), 1L, 0L)
