@@ -13,6 +13,11 @@ Public Module Mod_Global
     ErrorLog
     WarningLog
     InformationLog
+    ' The names the server logs with, stored under the same three values.
+    SystemError = ErrorLog
+    SystemWarning = WarningLog
+    SystemInformation = InformationLog
+    Critical = ErrorLog
   End Enum
 
   Public Structure LogInformationType

@@ -54,9 +54,6 @@ Public Class AdvancedTextBox
         End Get
     End Property
 
-    ''' <summary>What the box shows of the record it holds.</summary>
-    Public Property Display As DisplayMode = DisplayMode.Codes
-
     Public Property Code As String
         Get
             Return _typLookup.Code
@@ -95,7 +92,7 @@ Public Class AdvancedTextBox
         If Not bAlwaysBrowse AndAlso Me.Text = "" Then
             _typLookup.Clear()
         Else
-            If Not bAlwaysBrowse Then bFound = _typLookup.Find(0, Me.Text, Me.Text, If(Display = DisplayMode.Descriptions, eSearchField.Description, eSearchField.Code))
+            If Not bAlwaysBrowse Then bFound = _typLookup.Find(0, Me.Text, Me.Text, eSearchField.Code)
             If Not bFound Then
                 bFound = _typLookup.Browse(Me, Me.Text)
                 If Not bFound AndAlso Not bAlwaysBrowse Then _typLookup.Clear()
@@ -114,17 +111,9 @@ Public Class AdvancedTextBox
         If _typLookup.ID <> lOldID Then RaiseEvent ID_Changed(Me, EventArgs.Empty)
     End Sub
 
+    ''' <summary>Shows the code of the record held.</summary>
     Private Sub ShowRecord()
-        Select Case Display
-            Case DisplayMode.Descriptions
-                Me.Text = _typLookup.Description
-            Case DisplayMode.Codes_Descriptions
-                Me.Text = If(_typLookup.Description = "", _typLookup.Code, _typLookup.Code & " - " & _typLookup.Description)
-            Case DisplayMode.Invisible
-                Me.Text = ""
-            Case Else
-                Me.Text = _typLookup.Code
-        End Select
+        Me.Text = _typLookup.Code
         _sLookedUpText = Me.Text
     End Sub
 

@@ -11,16 +11,33 @@ Imports System.Xml
 ''' </summary>
 Friend Class PageRenderer
 
+    ' Device pixels a millimetre. Everything is drawn in pixels: text placed on a millimetre page
+    ' unit lands in the wrong place under Mono's GDI+.
+    Private Shared _sngX As Single
+    Private Shared _sngY As Single
+
     Friend Shared Sub DrawPage(ByVal g As Graphics, ByVal sPage As String, ByVal dicImages As IDictionary, ByVal sWatermark As String)
-        g.PageUnit = GraphicsUnit.Millimeter
+        g.PageUnit = GraphicsUnit.Pixel
         g.SmoothingMode = SmoothingMode.AntiAlias
+        _sngX = CSng(g.DpiX / 25.4)
+        _sngY = CSng(g.DpiY / 25.4)
         Dim stgState As GraphicsState = g.Save()
-        g.TranslateTransform(CSng(PrintingMargin.Left), CSng(PrintingMargin.Top))
+        g.TranslateTransform(CSng(PrintingMargin.Left) * _sngX, CSng(PrintingMargin.Top) * _sngY)
         Dim xmlPage As XmlDocument = LoadPage(sPage)
         If xmlPage IsNot Nothing AndAlso xmlPage.DocumentElement IsNot Nothing Then DrawChildren(g, xmlPage.DocumentElement, dicImages)
         g.Restore(stgState)
         If If(sWatermark, "") <> "" Then DrawWatermark(g, sWatermark)
     End Sub
+
+    ''' <summary>A horizontal length or position attribute (millimetres) in pixels.</summary>
+    Private Shared Function PX(ByVal xmlNode As XmlNode, ByVal sngDefault As Single, ByVal ParamArray sNames() As String) As Single
+        Return Num(xmlNode, sngDefault, sNames) * _sngX
+    End Function
+
+    ''' <summary>A vertical length or position attribute (millimetres) in pixels.</summary>
+    Private Shared Function PY(ByVal xmlNode As XmlNode, ByVal sngDefault As Single, ByVal ParamArray sNames() As String) As Single
+        Return Num(xmlNode, sngDefault, sNames) * _sngY
+    End Function
 
     Friend Shared Function LoadPage(ByVal sPage As String) As XmlDocument
         Dim xmlPage As New XmlDocument With {.XmlResolver = Nothing}
@@ -122,12 +139,12 @@ Friend Class PageRenderer
                 Case "CENTER", "CENTRE" : sfmText.Alignment = StringAlignment.Center
                 Case "RIGHT" : sfmText.Alignment = StringAlignment.Far
             End Select
-            Dim sngX As Single = Num(xmlNode, 0, "X", "LEFT", "X1")
-            Dim sngY As Single = Num(xmlNode, 0, "Y", "TOP", "Y1")
-            Dim sngWidth As Single = Num(xmlNode, 0, "WIDTH")
-            Dim sngHeight As Single = Num(xmlNode, 0, "HEIGHT")
+            Dim sngX As Single = PX(xmlNode, 0, "X", "LEFT", "X1")
+            Dim sngY As Single = PY(xmlNode, 0, "Y", "TOP", "Y1")
+            Dim sngWidth As Single = PX(xmlNode, 0, "WIDTH")
+            Dim sngHeight As Single = PY(xmlNode, 0, "HEIGHT")
             If sngWidth > 0 Then
-                If sngHeight <= 0 Then sngHeight = 10000
+                If sngHeight <= 0 Then sngHeight = 100000
                 g.DrawString(sText, fntText, brsText, New RectangleF(sngX, sngY, sngWidth, sngHeight), sfmText)
             Else
                 g.DrawString(sText, fntText, brsText, sngX, sngY, sfmText)
@@ -140,13 +157,14 @@ Friend Class PageRenderer
         Dim sngY1 As Single = Num(xmlNode, 0, "Y1", "Y")
         Dim sngX2 As Single = Num(xmlNode, sngX1 + Num(xmlNode, 0, "WIDTH"), "X2")
         Dim sngY2 As Single = Num(xmlNode, sngY1 + Num(xmlNode, 0, "HEIGHT"), "Y2")
-        Using penLine As New Pen(ColourOf(Attr(xmlNode, "COLOR", "COLOUR"), Color.Black), Num(xmlNode, 0.2, "THICKNESS", "PEN-WIDTH"))
+        sngX1 *= _sngX : sngX2 *= _sngX : sngY1 *= _sngY : sngY2 *= _sngY
+        Using penLine As New Pen(ColourOf(Attr(xmlNode, "COLOR", "COLOUR"), Color.Black), PX(xmlNode, 0.2, "THICKNESS", "PEN-WIDTH"))
             g.DrawLine(penLine, sngX1, sngY1, sngX2, sngY2)
         End Using
     End Sub
 
     Private Shared Sub DrawBox(ByVal g As Graphics, ByVal xmlNode As XmlNode)
-        Dim rctBox As New RectangleF(Num(xmlNode, 0, "X", "LEFT", "X1"), Num(xmlNode, 0, "Y", "TOP", "Y1"), Num(xmlNode, 0, "WIDTH"), Num(xmlNode, 0, "HEIGHT"))
+        Dim rctBox As New RectangleF(PX(xmlNode, 0, "X", "LEFT", "X1"), PY(xmlNode, 0, "Y", "TOP", "Y1"), PX(xmlNode, 0, "WIDTH"), PY(xmlNode, 0, "HEIGHT"))
         Dim sFill As String = Attr(xmlNode, "FILL", "BACKCOLOR", "BACKCOLOUR")
         If If(sFill, "") <> "" Then
             Using brsFill As New SolidBrush(ColourOf(sFill, Color.White))
@@ -154,7 +172,7 @@ Friend Class PageRenderer
             End Using
         End If
         If Attr(xmlNode, "BORDER") <> "0" Then
-            Using penBox As New Pen(ColourOf(Attr(xmlNode, "COLOR", "COLOUR"), Color.Black), Num(xmlNode, 0.2, "THICKNESS", "PEN-WIDTH"))
+            Using penBox As New Pen(ColourOf(Attr(xmlNode, "COLOR", "COLOUR"), Color.Black), PX(xmlNode, 0.2, "THICKNESS", "PEN-WIDTH"))
                 g.DrawRectangle(penBox, rctBox.X, rctBox.Y, rctBox.Width, rctBox.Height)
             End Using
         End If
@@ -167,7 +185,7 @@ Friend Class PageRenderer
         If imgPicture Is Nothing Then Exit Sub
         Dim sngWidth As Single = Num(xmlNode, CSng(imgPicture.Width * 25.4 / Math.Max(1, imgPicture.HorizontalResolution)), "WIDTH")
         Dim sngHeight As Single = Num(xmlNode, CSng(imgPicture.Height * 25.4 / Math.Max(1, imgPicture.VerticalResolution)), "HEIGHT")
-        g.DrawImage(imgPicture, Num(xmlNode, 0, "X", "LEFT", "X1"), Num(xmlNode, 0, "Y", "TOP", "Y1"), sngWidth, sngHeight)
+        g.DrawImage(imgPicture, PX(xmlNode, 0, "X", "LEFT", "X1"), PY(xmlNode, 0, "Y", "TOP", "Y1"), sngWidth * _sngX, sngHeight * _sngY)
     End Sub
 
     Private Shared Sub DrawWatermark(ByVal g As Graphics, ByVal sWatermark As String)

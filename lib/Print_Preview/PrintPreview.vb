@@ -288,25 +288,46 @@ Public Class PrintPreview_CommonFunction
     Public Shared Function GetWrapText(ByRef sizMeasured As SizeF, ByVal sText As String, ByVal dWidth As Double, ByVal dHeight As Double, ByVal grGraphics As Object, ByVal fntFont As Font, ByRef iChars As Integer) As String
         iChars = 0
         If String.IsNullOrEmpty(sText) OrElse dWidth <= 0 OrElse dHeight <= 0 Then Return ""
-        Dim g As Graphics = TryCast(grGraphics, Graphics)
-        Dim bmpScratch As Bitmap = Nothing
-        Try
-            If g Is Nothing Then
-                bmpScratch = New Bitmap(1, 1)
-                g = Graphics.FromImage(bmpScratch)
-                g.PageUnit = UnitOf(grGraphics)
+        Dim gGiven As Graphics = TryCast(grGraphics, Graphics)
+        Dim eUnit As GraphicsUnit = If(gGiven IsNot Nothing, gGiven.PageUnit, UnitOf(grGraphics))
+        ' Measured in pixels on a scratch surface, then converted to the caller's unit
+        Using bmpScratch As New Bitmap(1, 1), g As Graphics = Graphics.FromImage(bmpScratch)
+            g.PageUnit = GraphicsUnit.Pixel
+            Dim dPerUnit As Double = PixelsPerUnit(eUnit, g.DpiY)
+            Dim iWidthPx As Integer = CInt(Math.Floor(dWidth * dPerUnit))
+            Dim dHeightPx As Double = dHeight * dPerUnit
+            ' The longest run of whole words (or, for one long word, of characters) whose wrapped
+            ' height stays within dHeight
+            Dim iLow As Integer = 0
+            Dim iHigh As Integer = sText.Length
+            Do While iLow < iHigh
+                Dim iMid As Integer = (iLow + iHigh + 1) \ 2
+                If g.MeasureString(sText.Substring(0, iMid), fntFont, iWidthPx).Height <= dHeightPx + 0.5 Then
+                    iLow = iMid
+                Else
+                    iHigh = iMid - 1
+                End If
+            Loop
+            iChars = iLow
+            If iChars < sText.Length AndAlso iChars > 0 Then
+                Dim iBreak As Integer = sText.LastIndexOf(" "c, iChars)
+                If iBreak > 0 Then iChars = iBreak + 1
             End If
-            Dim iLines As Integer
-            Using sfmWrap As New StringFormat(StringFormatFlags.LineLimit)
-                sizMeasured = g.MeasureString(sText, fntFont, New SizeF(CSng(dWidth), CSng(dHeight)), sfmWrap, iChars, iLines)
-            End Using
-            Return sText.Substring(0, iChars)
-        Finally
-            If bmpScratch IsNot Nothing Then
-                g.Dispose()
-                bmpScratch.Dispose()
-            End If
-        End Try
+            Dim sizPixels As SizeF = g.MeasureString(sText.Substring(0, iChars), fntFont, iWidthPx)
+            sizMeasured = New SizeF(CSng(sizPixels.Width / dPerUnit), CSng(sizPixels.Height / dPerUnit))
+        End Using
+        Return sText.Substring(0, iChars)
+    End Function
+
+    Private Shared Function PixelsPerUnit(ByVal eUnit As GraphicsUnit, ByVal sngDpi As Single) As Double
+        Select Case eUnit
+            Case GraphicsUnit.Millimeter : Return sngDpi / 25.4
+            Case GraphicsUnit.Inch : Return sngDpi
+            Case GraphicsUnit.Point : Return sngDpi / 72
+            Case GraphicsUnit.Document : Return sngDpi / 300
+            Case GraphicsUnit.Display : Return sngDpi / 100
+            Case Else : Return 1
+        End Select
     End Function
 
     ''' <summary>The GraphicsUnit named by the PageUnit of a printing graphics (millimetres when it has none).</summary>

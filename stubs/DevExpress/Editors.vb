@@ -1855,7 +1855,7 @@ Namespace DevExpress.XtraEditors
             Set(value As Object)
                 If TypeOf value Is Byte() Then
                     Using ms As New IO.MemoryStream(CType(value, Byte()))
-                        Image = New Bitmap(Drawing.Image.FromStream(ms))
+                        Image = New Bitmap(System.Drawing.Image.FromStream(ms))
                     End Using
                 ElseIf TypeOf value Is Image Then
                     Image = CType(value, Image)

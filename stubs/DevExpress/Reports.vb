@@ -1,0 +1,733 @@
+' Stand-in for DevExpress on plain Windows Forms: DevExpress.XtraReports (XtraReport, bands, XR controls, parameters,
+' ReportPrintTool). The report engine is a renderer and is not rebuilt: CreateDocument lays the report's texts (its
+' controls' texts, and the rows of a DataTable/DataView data source) onto one page; the exports write those texts
+' (see DevExpress.XtraPrinting.PlainExport); print and preview only raise their events.
+Imports DevExpress.XtraPrinting
+Imports DevExpress.XtraPrinting.Drawing
+Imports DevExpress.XtraReports.Parameters
+
+Namespace DevExpress.XtraReports.UI
+
+    Public Enum ReportUnit
+        HundredthsOfAnInch = 0
+        TenthsOfAMillimeter = 1
+        Pixels = 2
+    End Enum
+
+    Public Class ExpressionBinding
+        Public Sub New()
+        End Sub
+        Public Sub New(ByVal sPropertyName As String, ByVal sExpression As String)
+            PropertyName = sPropertyName : Expression = sExpression
+        End Sub
+        Public Sub New(ByVal sEventName As String, ByVal sPropertyName As String, ByVal sExpression As String)
+            EventName = sEventName : PropertyName = sPropertyName : Expression = sExpression
+        End Sub
+        Public Property EventName As String = "BeforePrint"
+        Public Property PropertyName As String = ""
+        Public Property Expression As String = ""
+    End Class
+
+    Public Class XRControlCollection
+        Inherits ObjectModel.Collection(Of XRControl)
+        Private ReadOnly _owner As XRControl
+        Public Sub New(ByVal owner As XRControl)
+            _owner = owner
+        End Sub
+        Public Sub AddRange(ByVal items As XRControl())
+            For Each c In items
+                Add(c)
+            Next
+        End Sub
+        Default Public Overloads ReadOnly Property Item(ByVal sName As String) As XRControl
+            Get
+                Return Me.FirstOrDefault(Function(c) String.Equals(c.Name, sName, StringComparison.OrdinalIgnoreCase))
+            End Get
+        End Property
+        Protected Overrides Sub InsertItem(index As Integer, item As XRControl)
+            item.Parent = _owner
+            MyBase.InsertItem(index, item)
+        End Sub
+    End Class
+
+    ''' <summary>A control of a report: its text, font, bounds and child controls.</summary>
+    Public Class XRControl
+        Inherits Component
+        Private ReadOnly _controls As XRControlCollection
+        Public Event BeforePrint As EventHandler
+
+        Public Sub New()
+            _controls = New XRControlCollection(Me)
+        End Sub
+        Public ReadOnly Property Controls As XRControlCollection
+            Get
+                Return _controls
+            End Get
+        End Property
+        Public Property Parent As XRControl
+        Public Property Name As String = ""
+        Public Overridable Property Text As String = ""
+        Public Property Tag As Object
+        Public Property Visible As Boolean = True
+        Public Property Font As Font
+        Public Property ForeColor As Color = Color.Black
+        Public Property BackColor As Color = Color.Transparent
+        Public Property BorderColor As Color = Color.Black
+        Public Property BorderWidth As Single = 1
+        Public Property Borders As BorderSide
+        Public Property Padding As New DevExpress.XtraPrinting.PaddingInfo
+        Public Property TextAlignment As TextAlignment = TextAlignment.TopLeft
+        Public Property TextFormatString As String = ""
+        Public Property CanGrow As Boolean = True
+        Public Property CanShrink As Boolean
+        Public Property WordWrap As Boolean = True
+        Public Property Multiline As Boolean
+        Public Property KeepTogether As Boolean
+        Public Property Dpi As Single = 100
+        Public Property StyleName As String = ""
+        Public Property LocationF As PointF
+        Public Property SizeF As SizeF = New SizeF(100, 23)
+        Public ReadOnly Property ExpressionBindings As New List(Of ExpressionBinding)
+        Public ReadOnly Property StylePriority As New StylePriority
+        Public Property WidthF As Single
+            Get
+                Return SizeF.Width
+            End Get
+            Set(value As Single)
+                SizeF = New SizeF(value, SizeF.Height)
+            End Set
+        End Property
+        Public Property HeightF As Single
+            Get
+                Return SizeF.Height
+            End Get
+            Set(value As Single)
+                SizeF = New SizeF(SizeF.Width, value)
+            End Set
+        End Property
+        Public Property LeftF As Single
+            Get
+                Return LocationF.X
+            End Get
+            Set(value As Single)
+                LocationF = New PointF(value, LocationF.Y)
+            End Set
+        End Property
+        Public Property TopF As Single
+            Get
+                Return LocationF.Y
+            End Get
+            Set(value As Single)
+                LocationF = New PointF(LocationF.X, value)
+            End Set
+        End Property
+        Public Property BoundsF As RectangleF
+            Get
+                Return New RectangleF(LocationF, SizeF)
+            End Get
+            Set(value As RectangleF)
+                LocationF = value.Location : SizeF = value.Size
+            End Set
+        End Property
+        Public ReadOnly Property Report As XtraReport
+            Get
+                Dim p = Me
+                While p IsNot Nothing AndAlso Not TypeOf p Is XtraReport
+                    p = p.Parent
+                End While
+                Return TryCast(p, XtraReport)
+            End Get
+        End Property
+        Public Function FindControl(ByVal sName As String, ByVal bIgnoreCase As Boolean) As XRControl
+            For Each c In _controls
+                If String.Equals(c.Name, sName, If(bIgnoreCase, StringComparison.OrdinalIgnoreCase, StringComparison.Ordinal)) Then Return c
+                Dim f = c.FindControl(sName, bIgnoreCase)
+                If f IsNot Nothing Then Return f
+            Next
+            Return Nothing
+        End Function
+        Friend Sub RaiseBeforePrint()
+            RaiseEvent BeforePrint(Me, EventArgs.Empty)
+            For Each c In _controls.ToList()
+                c.RaiseBeforePrint()
+            Next
+        End Sub
+        ''' <summary>The texts this control puts on the page.</summary>
+        Friend Overridable Sub CollectText(ByVal lines As List(Of String))
+            If Not Visible Then Exit Sub
+            If Not String.IsNullOrEmpty(Text) Then lines.Add(Text)
+            For Each c In _controls
+                c.CollectText(lines)
+            Next
+        End Sub
+        Public Sub BeginInit()
+        End Sub
+        Public Sub EndInit()
+        End Sub
+    End Class
+
+    Public Class StylePriority
+        Public Property UseFont As Boolean = True
+        Public Property UseTextAlignment As Boolean = True
+        Public Property UseBorders As Boolean = True
+        Public Property UsePadding As Boolean = True
+        Public Property UseBackColor As Boolean = True
+        Public Property UseForeColor As Boolean = True
+        Public Property UseBorderColor As Boolean = True
+        Public Property UseBorderWidth As Boolean = True
+    End Class
+
+    Public Class XRLabel
+        Inherits XRControl
+        Public Property AutoWidth As Boolean
+        Public Property Angle As Single
+        Public ReadOnly Property Summary As New XRSummary
+    End Class
+
+    Public Class XRSummary
+        Public Property Running As Integer
+        Public Property Func As Integer
+        Public Property FormatString As String = ""
+    End Class
+
+    Public Class XRRichText
+        Inherits XRLabel
+        Public Property Rtf As String = ""
+    End Class
+
+    Public Class XRPageInfo
+        Inherits XRLabel
+        Public Property PageInfo As PageInfo = PageInfo.NumberOfTotal
+        Public Property StartPageNumber As Integer = 1
+        Friend Overrides Sub CollectText(lines As List(Of String))
+        End Sub
+    End Class
+
+    Public Class XRLine
+        Inherits XRControl
+        Public Property LineWidth As Single = 1
+        Public Property LineDirection As Integer
+        Public Property LineStyle As Drawing2D.DashStyle
+        Friend Overrides Sub CollectText(lines As List(Of String))
+        End Sub
+    End Class
+
+    Public Class XRPictureBox
+        Inherits XRControl
+        Public Property Image As Image
+        Public Property ImageUrl As String = ""
+        Public Property Sizing As Integer
+    End Class
+
+    Public Class XRTableCell
+        Inherits XRLabel
+        Public Property Weight As Double = 1
+        Public Property RowSpan As Integer = 1
+    End Class
+
+    Public Class XRTableCellCollection
+        Inherits ObjectModel.Collection(Of XRTableCell)
+        Private ReadOnly _row As XRTableRow
+        Public Sub New(ByVal row As XRTableRow)
+            _row = row
+        End Sub
+        Public Sub AddRange(ByVal items As XRTableCell())
+            For Each c In items
+                Add(c)
+            Next
+        End Sub
+        Protected Overrides Sub InsertItem(index As Integer, item As XRTableCell)
+            item.Parent = _row
+            MyBase.InsertItem(index, item)
+        End Sub
+    End Class
+
+    Public Class XRTableRow
+        Inherits XRControl
+        Private ReadOnly _cells As XRTableCellCollection
+        Public Sub New()
+            _cells = New XRTableCellCollection(Me)
+        End Sub
+        Public ReadOnly Property Cells As XRTableCellCollection
+            Get
+                Return _cells
+            End Get
+        End Property
+        Public Property Weight As Double = 1
+        Friend Overrides Sub CollectText(lines As List(Of String))
+            If Not Visible Then Exit Sub
+            Dim s = String.Join(vbTab, _cells.Where(Function(c) c.Visible).Select(Function(c) c.Text))
+            If s.Trim() <> "" Then lines.Add(s)
+        End Sub
+    End Class
+
+    Public Class XRTableRowCollection
+        Inherits ObjectModel.Collection(Of XRTableRow)
+        Private ReadOnly _table As XRTable
+        Public Sub New(ByVal table As XRTable)
+            _table = table
+        End Sub
+        Public Sub AddRange(ByVal items As XRTableRow())
+            For Each r In items
+                Add(r)
+            Next
+        End Sub
+        Public ReadOnly Property FirstRow As XRTableRow
+            Get
+                Return If(Count > 0, Me(0), Nothing)
+            End Get
+        End Property
+        Public ReadOnly Property LastRow As XRTableRow
+            Get
+                Return If(Count > 0, Me(Count - 1), Nothing)
+            End Get
+        End Property
+        Protected Overrides Sub InsertItem(index As Integer, item As XRTableRow)
+            item.Parent = _table
+            MyBase.InsertItem(index, item)
+        End Sub
+    End Class
+
+    Public Class XRTable
+        Inherits XRControl
+        Private ReadOnly _rows As XRTableRowCollection
+        Public Sub New()
+            _rows = New XRTableRowCollection(Me)
+        End Sub
+        Public ReadOnly Property Rows As XRTableRowCollection
+            Get
+                Return _rows
+            End Get
+        End Property
+        Public Sub BeginInit()
+        End Sub
+        Public Sub EndInit()
+        End Sub
+        Public Sub AdjustSize()
+        End Sub
+        Friend Overrides Sub CollectText(lines As List(Of String))
+            If Not Visible Then Exit Sub
+            For Each r In _rows
+                r.CollectText(lines)
+            Next
+        End Sub
+    End Class
+
+    ''' <summary>A band of a report (header, detail, footer ...).</summary>
+    Public Class Band
+        Inherits XRControl
+        Public Property KeepTogetherWithDetailReports As Boolean
+        Public Property PageBreak As Integer
+        Public Property RepeatEveryPage As Boolean
+        Public Property PrintOn As Integer
+    End Class
+
+    Public Class TopMarginBand
+        Inherits Band
+    End Class
+    Public Class BottomMarginBand
+        Inherits Band
+    End Class
+    Public Class ReportHeaderBand
+        Inherits Band
+    End Class
+    Public Class ReportFooterBand
+        Inherits Band
+    End Class
+    Public Class PageHeaderBand
+        Inherits Band
+    End Class
+    Public Class PageFooterBand
+        Inherits Band
+    End Class
+    Public Class GroupHeaderBand
+        Inherits Band
+        Public ReadOnly Property GroupFields As New List(Of GroupField)
+    End Class
+    Public Class GroupFooterBand
+        Inherits Band
+    End Class
+    Public Class DetailBand
+        Inherits Band
+        Public ReadOnly Property SortFields As New List(Of GroupField)
+    End Class
+    Public Class DetailReportBand
+        Inherits Band
+        Public Property DataSource As Object
+        Public Property DataMember As String = ""
+        Public ReadOnly Property Bands As New BandCollection(Me)
+    End Class
+
+    Public Class GroupField
+        Public Sub New()
+        End Sub
+        Public Sub New(ByVal sFieldName As String)
+            FieldName = sFieldName
+        End Sub
+        Public Property FieldName As String = ""
+        Public Property SortOrder As Integer
+    End Class
+
+    Public Class BandCollection
+        Inherits ObjectModel.Collection(Of Band)
+        Private ReadOnly _owner As XRControl
+        Public Sub New(ByVal owner As XRControl)
+            _owner = owner
+        End Sub
+        Public Sub AddRange(ByVal items As Band())
+            For Each b In items
+                Add(b)
+            Next
+        End Sub
+        Default Public Overloads ReadOnly Property Item(ByVal sName As String) As Band
+            Get
+                Return Me.FirstOrDefault(Function(b) String.Equals(b.Name, sName, StringComparison.OrdinalIgnoreCase))
+            End Get
+        End Property
+        Public Function GetBandByType(ByVal t As Type) As Band
+            Return Me.FirstOrDefault(Function(b) t.IsInstanceOfType(b))
+        End Function
+        Protected Overrides Sub InsertItem(index As Integer, item As Band)
+            item.Parent = _owner
+            MyBase.InsertItem(index, item)
+        End Sub
+    End Class
+
+    ''' <summary>A report: bands, data source, parameters, page settings and exports (texts only; see the file's top).</summary>
+    Public Class XtraReport
+        Inherits XRControl
+        Private ReadOnly _bands As BandCollection
+        Private ReadOnly _ps As New PrintingSystem
+        Private ReadOnly _parameters As New ParameterCollection
+        Public Event DataSourceDemanded As EventHandler
+        Public Event ParametersRequestBeforeShow As EventHandler
+
+        Public Sub New()
+            _bands = New BandCollection(Me)
+        End Sub
+
+        Public ReadOnly Property Bands As BandCollection
+            Get
+                Return _bands
+            End Get
+        End Property
+        Public ReadOnly Property PrintingSystem As PrintingSystemBase
+            Get
+                Return _ps
+            End Get
+        End Property
+        Public ReadOnly Property Pages As PageList
+            Get
+                Return _ps.Pages
+            End Get
+        End Property
+        Public ReadOnly Property Parameters As ParameterCollection
+            Get
+                Return _parameters
+            End Get
+        End Property
+        Public ReadOnly Property ExportOptions As ExportOptions
+            Get
+                Return _ps.ExportOptions
+            End Get
+        End Property
+        Public ReadOnly Property Watermark As Watermark
+            Get
+                Return _ps.Watermark
+            End Get
+        End Property
+        Public Property DataSource As Object
+        Public Property DataMember As String = ""
+        Public Property DataAdapter As Object
+        Public Property FilterString As String = ""
+        Public Property Landscape As Boolean
+        Public Property Margins As New Printing.Margins(100, 100, 100, 100)
+        Public Property PaperKind As Printing.PaperKind = Printing.PaperKind.A4
+        Public Property PageWidth As Integer = 827
+        Public Property PageHeight As Integer = 1169
+        Public Property ReportUnit As ReportUnit
+        Public Property PrinterName As String = ""
+        Public Property RequestParameters As Boolean = True
+        Public Property ShowPrintMarginsWarning As Boolean = True
+        Public Property ShowPrintStatusDialog As Boolean = True
+        Public Property ShowPreviewMarginLines As Boolean = True
+        Public Property DisplayName As String = ""
+        Public Property Version As String = ""
+        Public Property ScriptLanguage As Integer
+        Public Property ScriptsSource As String = ""
+        Public Property DrawWatermark As Boolean = True
+        Public Property SnapGridSize As Single
+
+        ''' <summary>Lays the report's texts onto a page (and a line per data row for each detail band).</summary>
+        Public Sub CreateDocument()
+            CreateDocument(False)
+        End Sub
+        Public Sub CreateDocument(ByVal bBuildPagesInBackground As Boolean)
+            RaiseBeforePrint()
+            Dim lines As New List(Of String)
+            For Each b In _bands.Where(Function(x) Not TypeOf x Is DetailBand)
+                b.CollectText(lines)
+            Next
+            Dim rows = DataRows()
+            For Each b In _bands.OfType(Of DetailBand)()
+                If rows.Count = 0 Then
+                    b.CollectText(lines)
+                Else
+                    For Each r In rows
+                        lines.Add(String.Join(vbTab, r.ItemArray.Select(Function(o) Convert.ToString(o))))
+                    Next
+                End If
+            Next
+            If Not _ps.ContinuousPageNumbering OrElse _ps.Pages.Count = 0 Then _ps.Pages.Clear()
+            _ps.Pages.Add(New Page(lines) With {.Index = _ps.Pages.Count})
+        End Sub
+
+        Private Function DataRows() As List(Of DataRow)
+            Dim ds = DataSource
+            If TypeOf ds Is DataSet Then
+                Dim dst = CType(ds, DataSet)
+                ds = If(DataMember <> "" AndAlso dst.Tables.Contains(DataMember), dst.Tables(DataMember), If(dst.Tables.Count > 0, dst.Tables(0), Nothing))
+            End If
+            If TypeOf ds Is DataTable Then Return CType(ds, DataTable).Rows.Cast(Of DataRow).ToList()
+            If TypeOf ds Is DataView Then Return CType(ds, DataView).Cast(Of DataRowView).Select(Function(v) v.Row).ToList()
+            Return New List(Of DataRow)
+        End Function
+
+        Private Sub EnsureDocument()
+            If _ps.Pages.Count = 0 Then CreateDocument()
+        End Sub
+
+        Public Sub ExportToPdf(ByVal sPath As String)
+            EnsureDocument() : PlainExport.WritePdf(sPath, _ps.Pages)
+        End Sub
+        Public Sub ExportToPdf(ByVal stream As IO.Stream)
+            EnsureDocument() : PlainExport.WritePdf(stream, _ps.Pages)
+        End Sub
+        Public Sub ExportToPdf(ByVal sPath As String, ByVal options As PdfExportOptions)
+            ExportToPdf(sPath)
+        End Sub
+        Public Sub ExportToPdf(ByVal stream As IO.Stream, ByVal options As PdfExportOptions)
+            ExportToPdf(stream)
+        End Sub
+        Public Sub ExportToHtml(ByVal sPath As String)
+            Using fs As New IO.FileStream(sPath, IO.FileMode.Create)
+                ExportToHtml(fs)
+            End Using
+        End Sub
+        Public Sub ExportToHtml(ByVal stream As IO.Stream)
+            EnsureDocument() : PlainExport.WriteHtml(stream, _ps.Pages)
+        End Sub
+        Public Sub ExportToHtml(ByVal sPath As String, ByVal options As HtmlExportOptions)
+            ExportToHtml(sPath)
+        End Sub
+        Public Sub ExportToHtml(ByVal stream As IO.Stream, ByVal options As HtmlExportOptions)
+            ExportToHtml(stream)
+        End Sub
+        Public Sub ExportToImage(ByVal sPath As String)
+            Using fs As New IO.FileStream(sPath, IO.FileMode.Create)
+                ExportToImage(fs, New ImageExportOptions)
+            End Using
+        End Sub
+        Public Sub ExportToImage(ByVal sPath As String, ByVal options As ImageExportOptions)
+            Using fs As New IO.FileStream(sPath, IO.FileMode.Create)
+                ExportToImage(fs, options)
+            End Using
+        End Sub
+        Public Sub ExportToImage(ByVal stream As IO.Stream, ByVal options As ImageExportOptions)
+            EnsureDocument() : PlainExport.WriteImage(stream, If(options, New ImageExportOptions).Format)
+        End Sub
+        Public Sub ExportToText(ByVal sPath As String)
+            ExportToText(sPath, New TextExportOptions)
+        End Sub
+        Public Sub ExportToText(ByVal sPath As String, ByVal options As TextExportOptions)
+            Using fs As New IO.FileStream(sPath, IO.FileMode.Create)
+                ExportToText(fs, options)
+            End Using
+        End Sub
+        Public Sub ExportToText(ByVal stream As IO.Stream, ByVal options As TextExportOptions)
+            EnsureDocument()
+            Dim opt = If(options, New TextExportOptions)
+            Dim pages = _ps.Pages.Select(Function(p) New Page(p.Lines.Select(Function(s) s.Replace(vbTab, opt.Separator)))).ToList()
+            PlainExport.WriteText(stream, pages, opt.Encoding)
+        End Sub
+        Public Sub ExportToCsv(ByVal sPath As String)
+            ExportToText(sPath, New CsvExportOptions)
+        End Sub
+        Public Sub ExportToCsv(ByVal sPath As String, ByVal options As CsvExportOptions)
+            ExportToText(sPath, options)
+        End Sub
+        Public Sub ExportToCsv(ByVal stream As IO.Stream, ByVal options As CsvExportOptions)
+            ExportToText(stream, options)
+        End Sub
+        Public Sub ExportToXls(ByVal sPath As String)
+            ExportToText(sPath, New TextExportOptions)
+        End Sub
+        Public Sub ExportToXls(ByVal sPath As String, ByVal options As XlsExportOptions)
+            ExportToText(sPath, New TextExportOptions)
+        End Sub
+        Public Sub ExportToXlsx(ByVal sPath As String)
+            ExportToText(sPath, New TextExportOptions)
+        End Sub
+        Public Sub ExportToXlsx(ByVal sPath As String, ByVal options As XlsxExportOptions)
+            ExportToText(sPath, New TextExportOptions)
+        End Sub
+        Public Sub ExportToRtf(ByVal sPath As String)
+            ExportToText(sPath, New TextExportOptions)
+        End Sub
+
+        ''' <summary>Printing needs a device: only StartPrint/EndPrint are raised.</summary>
+        Public Sub Print()
+            EnsureDocument() : _ps.RaisePrint()
+        End Sub
+        Public Sub Print(ByVal sPrinterName As String)
+            PrinterName = sPrinterName : Print()
+        End Sub
+        Public Sub ShowPreview()
+            EnsureDocument()
+        End Sub
+        Public Function ShowPreviewDialog() As DialogResult
+            EnsureDocument()
+            Return DialogResult.OK
+        End Function
+
+        Public Sub LoadLayout(ByVal sPath As String)
+        End Sub
+        Public Sub LoadLayout(ByVal stream As IO.Stream)
+        End Sub
+        Public Sub LoadLayoutFromXml(ByVal stream As IO.Stream)
+        End Sub
+        Public Sub SaveLayout(ByVal sPath As String)
+        End Sub
+        Public Sub SaveLayout(ByVal stream As IO.Stream)
+        End Sub
+        Public Sub SaveLayoutToXml(ByVal stream As IO.Stream)
+        End Sub
+        Public Shared Function FromFile(ByVal sPath As String, ByVal bLoadState As Boolean) As XtraReport
+            Return New XtraReport With {.Name = IO.Path.GetFileNameWithoutExtension(sPath)}
+        End Function
+        Public Shared Function FromStream(ByVal stream As IO.Stream, ByVal bLoadState As Boolean) As XtraReport
+            Return New XtraReport
+        End Function
+    End Class
+
+    ''' <summary>Prints or previews a report (the preview form shows nothing of the document).</summary>
+    Public Class ReportPrintTool
+        Implements IDisposable
+        Private ReadOnly _report As XtraReport
+        Private _preview As DevExpress.XtraPrinting.Preview.PrintPreviewFormEx
+
+        Public Sub New(ByVal report As XtraReport)
+            _report = report
+        End Sub
+        Public Sub New(ByVal report As XtraReport, ByVal bCreateDocument As Boolean)
+            _report = report
+            If bCreateDocument AndAlso report IsNot Nothing Then report.CreateDocument()
+        End Sub
+
+        Public ReadOnly Property Report As XtraReport
+            Get
+                Return _report
+            End Get
+        End Property
+        Public ReadOnly Property PrintingSystem As PrintingSystemBase
+            Get
+                Return _report.PrintingSystem
+            End Get
+        End Property
+        Public ReadOnly Property PreviewForm As DevExpress.XtraPrinting.Preview.PrintPreviewFormEx
+            Get
+                If _preview Is Nothing Then _preview = New DevExpress.XtraPrinting.Preview.PrintPreviewFormEx With {.PrintingSystem = PrintingSystem, .Text = _report.DisplayName}
+                Return _preview
+            End Get
+        End Property
+        Public ReadOnly Property PreviewRibbonForm As DevExpress.XtraPrinting.Preview.PrintPreviewFormEx
+            Get
+                Return PreviewForm
+            End Get
+        End Property
+        Public Property AutoShowParametersPanel As Boolean = True
+
+        Public Sub Print()
+            _report.Print()
+        End Sub
+        Public Sub Print(ByVal sPrinterName As String)
+            _report.Print(sPrinterName)
+        End Sub
+        Public Function PrintDialog() As Boolean?
+            _report.Print()
+            Return True
+        End Function
+        Public Sub ShowPreview()
+            _report.ShowPreview()
+        End Sub
+        Public Sub ShowPreviewDialog()
+            _report.ShowPreviewDialog()
+        End Sub
+        Public Sub ShowRibbonPreview()
+            _report.ShowPreview()
+        End Sub
+        Public Sub ShowRibbonPreviewDialog()
+            _report.ShowPreviewDialog()
+        End Sub
+        Public Sub ClosePreview()
+        End Sub
+        Public Sub Dispose() Implements IDisposable.Dispose
+            If _preview IsNot Nothing Then _preview.Dispose()
+        End Sub
+    End Class
+
+End Namespace
+
+Namespace DevExpress.XtraPrinting
+    Public Class PaddingInfo
+        Public Sub New()
+        End Sub
+        Public Sub New(ByVal iLeft As Integer, ByVal iRight As Integer, ByVal iTop As Integer, ByVal iBottom As Integer)
+            Left = iLeft : Right = iRight : Top = iTop : Bottom = iBottom
+        End Sub
+        Public Sub New(ByVal iLeft As Integer, ByVal iRight As Integer, ByVal iTop As Integer, ByVal iBottom As Integer, ByVal sDpi As Single)
+            Me.New(iLeft, iRight, iTop, iBottom)
+        End Sub
+        Public Property Left As Integer
+        Public Property Right As Integer
+        Public Property Top As Integer
+        Public Property Bottom As Integer
+        Public Property All As Integer
+            Get
+                Return Left
+            End Get
+            Set(value As Integer)
+                Left = value : Right = value : Top = value : Bottom = value
+            End Set
+        End Property
+    End Class
+End Namespace
+
+Namespace DevExpress.XtraReports.Parameters
+
+    Public Class Parameter
+        Inherits Component
+        Public Property Name As String = ""
+        Public Property Description As String = ""
+        Public Property Value As Object
+        Public Property Type As Type = GetType(String)
+        Public Property Visible As Boolean = True
+        Public Property MultiValue As Boolean
+        Public Property AllowNull As Boolean
+    End Class
+
+    Public Class ParameterCollection
+        Inherits ObjectModel.Collection(Of Parameter)
+        Default Public Overloads ReadOnly Property Item(ByVal sName As String) As Parameter
+            Get
+                Return Me.FirstOrDefault(Function(p) String.Equals(p.Name, sName, StringComparison.OrdinalIgnoreCase))
+            End Get
+        End Property
+        Public Sub AddRange(ByVal items As Parameter())
+            For Each p In items
+                Add(p)
+            Next
+        End Sub
+    End Class
+
+End Namespace
