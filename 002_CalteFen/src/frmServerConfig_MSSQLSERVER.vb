@@ -5,7 +5,7 @@ Imports License_Security
 Public Class frmServerConfig_MSSQLSERVER
 	Dim _IncludeLanguage As Boolean = False
 	Dim _CreateNewDatabase As Boolean = False
-	Dim _typServerInfo As cls_ServerInfo
+	Dim _typServerInfo As New cls_ServerInfo
 	Dim _IniFileProcessor As New Processor(gchlHandler)
 
 	Dim cmlCommonFunction As New CommonFunctions

@@ -39,6 +39,14 @@ Public Class Listing
     Public Property ExactMatch As Boolean
     ''' <summary>True once ListData has filled the grid.</summary>
     Public Property HasListed As Boolean
+    ''' <summary>
+    ''' Values a lookup box hands on for the grid's query: each goes in place of the marker
+    ''' %NAME% (a key without the percent signs gets them); True and False become 1 and 0.
+    ''' SearchField1Value and SearchField2Value fill %SearchField1% and %SearchField2%.
+    ''' </summary>
+    Public Property SearchConditions As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
+    Public Property SearchField1Value As String = ""
+    Public Property SearchField2Value As String = ""
 
     Public Sub New()
         MyBase.New()
@@ -72,6 +80,14 @@ Public Class Listing
     Public Overridable Sub ListData()
         Try
             dgListing.QueryObject = QueryObject
+            For Each kvpCondition As KeyValuePair(Of String, Object) In SearchConditions
+                Dim sMarker As String = If(kvpCondition.Key.StartsWith("%"), kvpCondition.Key, "%" & kvpCondition.Key & "%")
+                Dim oValue As Object = kvpCondition.Value
+                If TypeOf oValue Is Boolean Then oValue = If(CBool(oValue), 1, 0)
+                dgListing.SQLVariables(sMarker) = If(oValue Is Nothing, "", oValue.ToString)
+            Next
+            If SearchField1Value <> "" Then dgListing.SQLVariables("%SearchField1%") = SearchField1Value
+            If SearchField2Value <> "" Then dgListing.SQLVariables("%SearchField2%") = SearchField2Value
             dgListing.RefreshData(False)
             Dim dtvRows As DataView = TryCast(dgListing.DataSource, DataView)
             If dtvRows Is Nothing Then Exit Sub

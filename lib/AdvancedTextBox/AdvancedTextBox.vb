@@ -47,6 +47,39 @@ Public Class AdvancedTextBox
         End Set
     End Property
 
+    ''' <summary>When True a typed code that matches no record is not browsed for.</summary>
+    Public Property AlwaysExactMatch As Boolean
+
+    Public Property SearchField1Value As String
+        Get
+            Return _typLookup.SearchField1Value
+        End Get
+        Set(ByVal Value As String)
+            _typLookup.SearchField1Value = If(Value, "")
+        End Set
+    End Property
+
+    Public Property SearchField2Value As String
+        Get
+            Return _typLookup.SearchField2Value
+        End Get
+        Set(ByVal Value As String)
+            _typLookup.SearchField2Value = If(Value, "")
+        End Set
+    End Property
+
+    ''' <summary>Values for the %NAME% markers of the lookup; Nothing when the marker has none.</summary>
+    Public Property SearchCondition(ByVal sMarker As String) As Object
+        Get
+            Dim oValue As Object = Nothing
+            _typLookup.SearchConditions.TryGetValue(sMarker, oValue)
+            Return oValue
+        End Get
+        Set(ByVal Value As Object)
+            _typLookup.SearchConditions(sMarker) = Value
+        End Set
+    End Property
+
     ''' <summary>True when the text shown is the record last found (it was not typed over since).</summary>
     Public ReadOnly Property IsExactMatch As Boolean
         Get
@@ -93,7 +126,7 @@ Public Class AdvancedTextBox
             _typLookup.Clear()
         Else
             If Not bAlwaysBrowse Then bFound = _typLookup.Find(0, Me.Text, Me.Text, eSearchField.Code)
-            If Not bFound Then
+            If Not bFound AndAlso (bAlwaysBrowse OrElse Not AlwaysExactMatch) Then
                 bFound = _typLookup.Browse(Me, Me.Text)
                 If Not bFound AndAlso Not bAlwaysBrowse Then _typLookup.Clear()
             End If

@@ -75,6 +75,12 @@ Public Class clsAdvancedTextBox
                 Dim oHandler As Object = CentralHandler
                 Dim frmListing As Object = oHandler.ApplicationObject.GetForm(MenuName)
                 If frmListing Is Nothing Then Return False
+                ' A listing takes the lookup's conditions for its query
+                If frmListing.GetType.GetProperty("SearchConditions") IsNot Nothing Then
+                    frmListing.SearchConditions = New Dictionary(Of String, Object)(SearchConditions, StringComparer.OrdinalIgnoreCase)
+                    frmListing.SearchField1Value = SearchField1Value
+                    frmListing.SearchField2Value = SearchField2Value
+                End If
                 Dim dlgResult As DialogResult
                 If ctlOwner IsNot Nothing AndAlso ctlOwner.FindForm IsNot Nothing Then
                     dlgResult = CType(frmListing, Form).ShowDialog(ctlOwner.FindForm)
@@ -97,6 +103,13 @@ Public Class clsAdvancedTextBox
                 If dtvRows Is Nothing Then Return False
                 If dtvRows.Count = 0 AndAlso sCondition <> "" Then dtvRows = GetParamRows("", Nothing)
                 If dtvRows Is Nothing OrElse dtvRows.Count = 0 Then Return False
+                If dtvRows.Count = 1 AndAlso sCondition <> "" Then
+                    ' A single row containing the text is taken without asking
+                    With dtvRows(0)
+                        SetResult(CLng(.Item("ID")), .Item("Code").ToString, .Item("Description").ToString, Val(.Item("NumField1").ToString))
+                    End With
+                    Return True
+                End If
                 Using frmPick As New frmSelect(ParamName, dtvRows)
                     If frmPick.ShowDialog() <> DialogResult.OK OrElse frmPick.SelectedRow Is Nothing Then Return False
                     With frmPick.SelectedRow

@@ -99,8 +99,10 @@ Public Class LANTAVIA_DX_TreeListNode
         MyBase.New(nodeID, owner)
     End Sub
 
-    ''' <summary>Opens the node; with bExpandChildren its whole branch.</summary>
+    ''' <summary>Opens the node (unless its tree list's CanExpand is off); with bExpandChildren its whole branch.</summary>
     Public Sub Expand(ByVal bExpandChildren As Boolean)
+        Dim tlOwner As LANTAVIA_DX_TreeList = TryCast(Me.TreeList, LANTAVIA_DX_TreeList)
+        If tlOwner IsNot Nothing AndAlso Not tlOwner.CanExpand Then Exit Sub
         If bExpandChildren Then
             Me.ExpandAll()
         Else

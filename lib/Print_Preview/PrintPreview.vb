@@ -12,7 +12,7 @@ Public Class PrintPreview
     Public Shared Property ErrorException As Exception
     Public Shared Property SuppressErrors As Boolean
 
-    ''' <summary>The superuser's preview also shows each page's XML.</summary>
+    ''' <summary>The superuser may edit each page's XML before the preview shows it.</summary>
     Public Property EditingMode As Boolean
     ''' <summary>Drawn across every page when set.</summary>
     Public Property WatermarkText As String = ""
@@ -32,11 +32,11 @@ Public Class PrintPreview
     Public Sub PrintPreview(ByVal sPages() As String, ByVal oParent As Object, ByVal dicImages As IDictionary, ByVal typOptions As PrintingOptions)
         Try
             If _bSilent OrElse sPages Is Nothing OrElse sPages.Length = 0 Then Exit Sub
+            If EditingMode Then sPages = EditPages(sPages, TryCast(oParent, IWin32Window))
             Using pdcDocument As PrintDocument = CreateDocument(sPages, dicImages, Nothing), dlgPreview As New PrintPreviewDialog
                 dlgPreview.Document = pdcDocument
                 dlgPreview.Text = If(typOptions IsNot Nothing AndAlso typOptions.ExportOptions.Filename <> "", typOptions.ExportOptions.Filename, "Print Preview")
                 dlgPreview.WindowState = FormWindowState.Maximized
-                If EditingMode Then dlgPreview.Tag = String.Join(vbCrLf, sPages)
                 Dim wndOwner As IWin32Window = TryCast(oParent, IWin32Window)
                 If wndOwner IsNot Nothing Then
                     dlgPreview.ShowDialog(wndOwner)
@@ -189,6 +189,36 @@ Public Class PrintPreview
 #End Region
 
 #Region "Rendering"
+
+    ''' <summary>Shows each page's XML in an editor; the edited pages are returned (the given ones when cancelled).</summary>
+    Private Shared Function EditPages(ByVal sPages() As String, ByVal wndOwner As IWin32Window) As String()
+        Using frmEdit As New Form, tabPages As New TabControl, btnOK As New Button, pnlButtons As New Panel
+            frmEdit.Text = "Page Layout"
+            frmEdit.Size = New Size(800, 600)
+            frmEdit.StartPosition = FormStartPosition.CenterParent
+            tabPages.Dock = DockStyle.Fill
+            For i As Integer = 0 To sPages.Length - 1
+                Dim tpgPage As New TabPage("Page " & (i + 1))
+                tpgPage.Controls.Add(New TextBox With {.Multiline = True, .ScrollBars = ScrollBars.Both, .WordWrap = False, .Dock = DockStyle.Fill, .Text = sPages(i)})
+                tabPages.TabPages.Add(tpgPage)
+            Next
+            btnOK.Text = "OK"
+            btnOK.DialogResult = DialogResult.OK
+            btnOK.Dock = DockStyle.Right
+            pnlButtons.Height = 30
+            pnlButtons.Dock = DockStyle.Bottom
+            pnlButtons.Controls.Add(btnOK)
+            frmEdit.Controls.Add(tabPages)
+            frmEdit.Controls.Add(pnlButtons)
+            frmEdit.AcceptButton = btnOK
+            If frmEdit.ShowDialog(wndOwner) <> DialogResult.OK Then Return sPages
+            Dim sEdited(sPages.Length - 1) As String
+            For i As Integer = 0 To sPages.Length - 1
+                sEdited(i) = tabPages.TabPages(i).Controls(0).Text
+            Next
+            Return sEdited
+        End Using
+    End Function
 
     Private Function CreateDocument(ByVal sPages() As String, ByVal dicImages As IDictionary, ByVal pstSettings As PrinterSettings) As PrintDocument
         Dim pdcDocument As New PrintDocument
