@@ -9,6 +9,19 @@ Imports DevExpress.XtraGrid.Views.Grid
 
 Namespace DevExpress.XtraGrid
 
+    Public Enum ColumnGroupInterval
+        [Default] = 0
+        Value = 1
+        [Date] = 2
+        DateMonth = 3
+        DateYear = 4
+        DateRange = 5
+        Alphabetical = 6
+        DisplayText = 7
+        DateQuarter = 8
+        DateWeek = 9
+    End Enum
+
     Public Enum FormatConditionEnum
         None = 0
         Equal = 1
@@ -379,6 +392,7 @@ Namespace DevExpress.XtraGrid
             ShowInGroupColumnFooter = oShowInColumn
         End Sub
         Public Property ShowInGroupColumnFooter As GridColumn
+        Public Property ShowInGroupColumnFooterName As String = ""
     End Class
 
     Public Class GridColumnSummaryItem
@@ -402,6 +416,11 @@ Namespace DevExpress.XtraGrid
         End Sub
         Public Overloads Function Add(ByVal eType As DevExpress.Data.SummaryItemType, ByVal sFieldName As String) As GridGroupSummaryItem
             Dim i As New GridGroupSummaryItem(eType, sFieldName, Nothing, "")
+            Add(i)
+            Return i
+        End Function
+        Public Overloads Function Add(ByVal eType As DevExpress.Data.SummaryItemType, ByVal sFieldName As String, ByVal sDisplayFormat As String) As GridSummaryItem
+            Dim i As New GridColumnSummaryItem(eType, sFieldName, sDisplayFormat)
             Add(i)
             Return i
         End Function
@@ -493,6 +512,7 @@ Namespace DevExpress.XtraGrid.Columns
         Public Property MinWidth As Integer = 20
         Public Property MaxWidth As Integer
         Public Property GroupIndex As Integer = -1
+        Public Property GroupInterval As DevExpress.XtraGrid.ColumnGroupInterval
         Public Property SortIndex As Integer = -1
         Public Property UnboundType As DevExpress.Data.UnboundColumnType
         Public Property UnboundExpression As String = ""

@@ -1261,6 +1261,48 @@ Namespace DevExpress.XtraGrid.Views.Base
         Public Sub ExportToText(ByVal sFilePath As String)
             ExportToCsv(sFilePath)
         End Sub
+        ''' <summary>Writes the rows shown with the options' separator, as text, to a stream.</summary>
+        Public Sub ExportToCsv(ByVal stream As IO.Stream, ByVal options As DevExpress.XtraPrinting.TextExportOptions)
+            Dim opt = If(options, New DevExpress.XtraPrinting.CsvExportOptions)
+            Dim cols = VisibleColumns
+            Dim q = Function(s As String) As String
+                        s = If(s, "")
+                        If opt.QuoteStringsWithSeparators AndAlso (s.Contains(opt.Separator) OrElse s.Contains("""")) Then Return """" & s.Replace("""", """""") & """"
+                        Return s
+                    End Function
+            Dim sw As New IO.StreamWriter(stream, If(opt.Encoding, Text.Encoding.UTF8), 4096, True)
+            sw.WriteLine(String.Join(opt.Separator, cols.Select(Function(c) q(c.GetCaption))))
+            For i = 0 To RowCount - 1
+                Dim iRow = i
+                sw.WriteLine(String.Join(opt.Separator, cols.Select(Function(c) q(If(opt.TextExportMode = DevExpress.XtraPrinting.TextExportMode.Value, Convert.ToString(GetRowCellValue(iRow, c)), GetRowCellDisplayText(iRow, c))))))
+            Next
+            sw.Flush()
+        End Sub
+        Public Sub ExportToCsv(ByVal sFilePath As String, ByVal options As DevExpress.XtraPrinting.TextExportOptions)
+            Using fs As New IO.FileStream(sFilePath, IO.FileMode.Create)
+                ExportToCsv(fs, options)
+            End Using
+        End Sub
+        Public Sub ExportToText(ByVal stream As IO.Stream, ByVal options As DevExpress.XtraPrinting.TextExportOptions)
+            ExportToCsv(stream, If(options, New DevExpress.XtraPrinting.TextExportOptions))
+        End Sub
+        Public Sub ExportToText(ByVal sFilePath As String, ByVal options As DevExpress.XtraPrinting.TextExportOptions)
+            ExportToCsv(sFilePath, If(options, New DevExpress.XtraPrinting.TextExportOptions))
+        End Sub
+        ''' <summary>The spreadsheet formats are not written by this stand-in: the rows go out as comma-separated text.</summary>
+        Public Sub ExportToXls(ByVal stream As IO.Stream, ByVal options As DevExpress.XtraPrinting.XlsExportOptions)
+            ExportToCsv(stream, New DevExpress.XtraPrinting.CsvExportOptions)
+        End Sub
+        Public Sub ExportToXlsx(ByVal stream As IO.Stream, ByVal options As DevExpress.XtraPrinting.XlsxExportOptions)
+            ExportToCsv(stream, New DevExpress.XtraPrinting.CsvExportOptions)
+        End Sub
+        Public Sub ExportToXls(ByVal stream As IO.Stream)
+            ExportToCsv(stream, New DevExpress.XtraPrinting.CsvExportOptions)
+        End Sub
+        Public Sub ExportToXlsx(ByVal stream As IO.Stream)
+            ExportToCsv(stream, New DevExpress.XtraPrinting.CsvExportOptions)
+        End Sub
+
         Private Shared Function Quote(ByVal s As String) As String
             s = If(s, "")
             If s.IndexOfAny(New Char() {","c, """"c, ControlChars.Cr, ControlChars.Lf}) >= 0 Then Return """" & s.Replace("""", """""") & """"
@@ -1553,6 +1595,7 @@ Namespace DevExpress.XtraGrid.Views.Grid
         Public Property EnableGroupPanelMenu As Boolean = True
         Public Property ShowAutoFilterRowItem As Boolean = True
         Public Property ShowGroupSortSummaryItems As Boolean = True
+        Public Property ShowGroupSummaryEditorItem As Boolean
     End Class
 
     Public Class GridOptionsDetail

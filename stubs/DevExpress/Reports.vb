@@ -3,7 +3,6 @@
 ' controls' texts, and the rows of a DataTable/DataView data source) onto one page; the exports write those texts
 ' (see DevExpress.XtraPrinting.PlainExport); print and preview only raise their events.
 Imports DevExpress.XtraPrinting
-Imports DevExpress.XtraPrinting.Drawing
 Imports DevExpress.XtraReports.Parameters
 
 Namespace DevExpress.XtraReports.UI
@@ -562,6 +561,24 @@ Namespace DevExpress.XtraReports.UI
         Public Sub ExportToXls(ByVal sPath As String)
             ExportToText(sPath, New TextExportOptions)
         End Sub
+        Public Sub ExportToXls(ByVal stream As IO.Stream, ByVal options As XlsExportOptions)
+            ExportToText(stream, New TextExportOptions)
+        End Sub
+        Public Sub ExportToXlsx(ByVal stream As IO.Stream, ByVal options As XlsxExportOptions)
+            ExportToText(stream, New TextExportOptions)
+        End Sub
+        Public Sub ExportToXlsx(ByVal stream As IO.Stream)
+            ExportToText(stream, New TextExportOptions)
+        End Sub
+        Public Sub ExportToXls(ByVal stream As IO.Stream)
+            ExportToText(stream, New TextExportOptions)
+        End Sub
+        Public Sub ExportToRtf(ByVal stream As IO.Stream)
+            ExportToText(stream, New TextExportOptions)
+        End Sub
+        Public Sub ExportToText(ByVal stream As IO.Stream)
+            ExportToText(stream, New TextExportOptions)
+        End Sub
         Public Sub ExportToXls(ByVal sPath As String, ByVal options As XlsExportOptions)
             ExportToText(sPath, New TextExportOptions)
         End Sub
@@ -646,6 +663,7 @@ Namespace DevExpress.XtraReports.UI
             End Get
         End Property
         Public Property AutoShowParametersPanel As Boolean = True
+        Public Property PrinterSettings As New Printing.PrinterSettings
 
         Public Sub Print()
             _report.Print()

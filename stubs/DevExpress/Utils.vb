@@ -272,6 +272,14 @@ Namespace DevExpress.Utils
                 Return _text
             End Get
         End Property
+        Public Property HAlignment As HorzAlignment
+            Get
+                Return _text.HAlignment
+            End Get
+            Set(value As HorzAlignment)
+                _text.HAlignment = value
+            End Set
+        End Property
 
         Public Sub BeginUpdate()
             _suspend += 1
