@@ -7,10 +7,11 @@ namespace LANTAVIA.Entities
     /// </summary>
     public class cls_CompanyChild
     {
+        public string CompanyCode { get; set; } = "";
         public string DatabaseName { get; set; } = "";
         public string IPAddress { get; set; } = "";
         public string Password { get; set; } = "";
-        public string PortNumber { get; set; } = "";
+        public int PortNumber { get; set; }
         public string UserName { get; set; } = "";
     }
 }

@@ -18,10 +18,13 @@ namespace LANTAVIA.Entities
         public string LodgementReference { get; set; } = "";
         public string Name { get; set; } = "";
         public string Notes { get; set; } = "";
+        public cls_Address OperationalAddress { get; set; } = new cls_Address();
+        public long OperationalAddressID { get; set; }
         public string OperationalContactPerson { get; set; } = "";
         public cls_Address PostalAddress { get; set; } = new cls_Address();
         public long PostalAddressID { get; set; }
         public string PostalContactPerson { get; set; } = "";
+        public long TermsID { get; set; }
         public string UserDef1 { get; set; } = "";
         public string UserDef2 { get; set; } = "";
         public string UserDef3 { get; set; } = "";

@@ -10,6 +10,7 @@ namespace LANTAVIA.Entities
     {
         public long ID { get; set; }
         public long CreditorID { get; set; }
+        public int CustomFieldNo { get; set; }
         public List<cls_CreditorCustomField> CustomFieldValues { get; set; } = new List<cls_CreditorCustomField>();
     }
 }

@@ -7,6 +7,7 @@ namespace LANTAVIA.Entities
     /// </summary>
     public class cls_CreditorYearlyMovement
     {
+        public long ID { get; set; }
         public long CreditorID { get; set; }
         public long CurrencyID { get; set; }
         public decimal CurrentBalance { get; set; }

@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using LANTAVIA.Enums;
 
 namespace LANTAVIA.Entities
@@ -11,11 +12,13 @@ namespace LANTAVIA.Entities
     {
         /// <summary>
         /// Value looked up in the CUSTOMER_ORDER_PHYSICAL_STATUS parameter group (clsParamVar.GetID).
+        /// Picked matches eCustOrdPhysicalStatus.Picked; ConsignmentPrepared has no member there and
+        /// takes the next free value.
         /// </summary>
         public enum OrderStatusEnum
         {
-            Picked = 1,
-            ConsignmentPrepared = 2
+            Picked = (int)eCustOrdPhysicalStatus.Picked,
+            ConsignmentPrepared = 12
         }
 
         public long ID { get; set; }
@@ -32,7 +35,7 @@ namespace LANTAVIA.Entities
         public long ConsignmentDebtorID { get; set; }
         public long ConsignmentID { get; set; }
         public string ConsignmentReference { get; set; } = "";
-        public cls_Debtor Customer { get; set; }
+        public cls_Debtor Customer { get; set; } = new cls_Debtor();
         public string CustomerDocRef { get; set; } = "";
         public long CustomerID { get; set; }
         public cls_CustomerOrderExtraCharges[] CustomerOrderExtraCharges { get; set; } = Array.Empty<cls_CustomerOrderExtraCharges>();
@@ -65,7 +68,6 @@ namespace LANTAVIA.Entities
         public string ExternalInvoiceStatus { get; set; } = "";
         public string ExternalOrderType { get; set; } = "";
         public long FinancialStatusID { get; set; }
-        public decimal GetTotalCubic { get; set; }
         public YesNoType GradedStockOnly { get; set; }
         public long GradeID { get; set; }
         public string ImportFileName { get; set; } = "";
@@ -125,5 +127,14 @@ namespace LANTAVIA.Entities
         public long _OrigOperationalStatusID { get; set; }
         public long _ParentWarehouseID { get; set; }
         public bool _WarehouseInStocktake { get; set; }
+
+        /// <summary>
+        /// Total volume of the order: the sum of its shipment details' Volume, as GetShipmentTotals sums
+        /// it in the database.
+        /// </summary>
+        public decimal GetTotalCubic()
+        {
+            return CustomerOrderShipmentDetails == null ? 0 : CustomerOrderShipmentDetails.Sum(x => x.Volume);
+        }
     }
 }

@@ -20,6 +20,7 @@ namespace LANTAVIA.Entities
         public double QtyOrdered { get; set; }
         public double QtyShipped { get; set; }
         public YesNoType ShortStockFlag { get; set; }
+        public double SOHQtyAllocated { get; set; }
         public double SOHQuantity { get; set; }
         public string _ProductCode { get; set; } = "";
         public string _ProductDesc { get; set; } = "";

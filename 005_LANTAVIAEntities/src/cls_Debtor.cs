@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using LANTAVIA.Enums;
 
 namespace LANTAVIA.Entities
@@ -140,6 +141,7 @@ namespace LANTAVIA.Entities
         public bool _CreateSenderReceiver { get; set; }
         public bool _LogoHasChanged { get; set; }
         public cls_Param _TradingTerms { get; set; }
+        public List<cls_DeliveryChargeAccount> _typDeliveryChargeAccounts { get; set; } = new List<cls_DeliveryChargeAccount>();
 
         public cls_Debtor Clone()
         {

@@ -8,6 +8,9 @@ namespace LANTAVIA.Entities
     public class cls_DebtorCustomField
     {
         public string CustomField { get; set; } = "";
+        /// <summary>
+        /// Number of CustomFieldN columns read and written; 40, as for product custom fields.
+        /// </summary>
         public const int CustomFieldCount = 40;
         public long CustomFieldNo { get; set; }
     }

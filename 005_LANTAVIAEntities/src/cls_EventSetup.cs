@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using LANTAVIA.Enums;
 
 namespace LANTAVIA.Entities
 {
@@ -21,7 +22,7 @@ namespace LANTAVIA.Entities
         public long EventTypeID { get; set; }
         public string FieldSeparator { get; set; } = "";
         public string FileExtension { get; set; } = "";
-        public int FileIncludesHeaders { get; set; }
+        public YesNoType FileIncludesHeaders { get; set; }
         public string FileLocation { get; set; } = "";
         public string FileName { get; set; } = "";
         public int FTPSecureFlag { get; set; }
@@ -39,11 +40,11 @@ namespace LANTAVIA.Entities
         public long TemplateID { get; set; }
         public string Url { get; set; } = "";
         public string UserName { get; set; } = "";
-        public int UseSFTPFlag { get; set; }
+        public YesNoType UseSFTPFlag { get; set; }
         public bool _Deleted { get; set; }
         public string _EventTypeDesc { get; set; } = "";
-        public string _EventTypeEnum { get; set; } = "";
-        public string _NotificationDataTypeEnum { get; set; } = "";
-        public string _NotificationDeliveryTypeEnum { get; set; } = "";
+        public long _EventTypeEnum { get; set; }
+        public long _NotificationDataTypeEnum { get; set; }
+        public long _NotificationDeliveryTypeEnum { get; set; }
     }
 }

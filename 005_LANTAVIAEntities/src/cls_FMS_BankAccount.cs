@@ -7,6 +7,10 @@ namespace LANTAVIA.Entities
     /// </summary>
     public class cls_FMS_BankAccount
     {
+        public string AccountName { get; set; } = "";
+        public string AccountNo { get; set; } = "";
+        public long BankID { get; set; }
+        public string BSBNo { get; set; } = "";
         public cls_Param _FMS_BANK { get; set; }
     }
 }

@@ -23,6 +23,10 @@ namespace LANTAVIA.Entities
         }
 
         public long ID { get; set; }
+        /// <summary>
+        /// Printed by clsPrintCashReceipt, which reads _AdjustmentTypeCode, _AdjustmentTypeDesc and
+        /// Amount from each item; nothing in the code fills the list or names its item type.
+        /// </summary>
         public List<object> Adjustments { get; set; } = new List<object>();
         public string AfterpayOrderNo { get; set; } = "";
         public YesNoType AutoCalculateFlag { get; set; }
@@ -55,6 +59,9 @@ namespace LANTAVIA.Entities
         public YesNoType ReconciliatedFlag { get; set; }
         public double SettlementDiscount { get; set; }
         public long StatusID { get; set; }
+        /// <summary>
+        /// Printed by clsPrintCashReceipt; nothing in the code fills the list or names its item type.
+        /// </summary>
         public List<object> SubLines { get; set; } = new List<object>();
         public decimal TotalAmount { get; set; }
         public decimal UnAllocatedAdjustment { get; set; }

@@ -17,5 +17,9 @@ namespace LANTAVIA.Entities
         public long GL_LocationID { get; set; }
         public long TaxID { get; set; }
         public double TaxInclAmount { get; set; }
+        public string _GLAccountName { get; set; } = "";
+        public string _GLAccountNo { get; set; } = "";
+        public string _GLLocation { get; set; } = "";
+        public string _TaxCode { get; set; } = "";
     }
 }

@@ -13,6 +13,7 @@ namespace LANTAVIA.Entities
         public string PeriodName { get; set; } = "";
         public string PeriodShortName { get; set; } = "";
         public DateTime PeriodStartDate { get; set; }
+        public long PeriodStatusID { get; set; }
         public long YearID { get; set; }
     }
 }

@@ -19,7 +19,11 @@ namespace LANTAVIA.Entities
         public cls_FMS_InvoiceSublines[] InvoiceSublines { get; set; } = Array.Empty<cls_FMS_InvoiceSublines>();
         public long LineID { get; set; }
         public string Notes { get; set; } = "";
-        public double NumField1 { get; set; }
+        /// <summary>
+        /// A whole number, unlike the other NumFields: TMS invoices keep the consignment ID here and
+        /// clsTMSInvoicePrint_Detail passes it straight to clsConsignment.GetConsignment(Long, ...).
+        /// </summary>
+        public long NumField1 { get; set; }
         public double NumField10 { get; set; }
         public double NumField2 { get; set; }
         public double NumField3 { get; set; }

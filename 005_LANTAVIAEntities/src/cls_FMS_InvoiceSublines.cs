@@ -12,13 +12,15 @@ namespace LANTAVIA.Entities
         public long InvoiceLineID { get; set; }
         public long LineID { get; set; }
         public double NumField1 { get; set; }
+        public double NumField10 { get; set; }
         public double NumField2 { get; set; }
         public double NumField3 { get; set; }
         public double NumField4 { get; set; }
         public double NumField5 { get; set; }
         public double NumField6 { get; set; }
         public double NumField7 { get; set; }
-        public long PreInvoiceLineID { get; set; }
+        public double NumField8 { get; set; }
+        public double NumField9 { get; set; }
         public string TextField1 { get; set; } = "";
         public string TextField2 { get; set; } = "";
         public string TextField3 { get; set; } = "";

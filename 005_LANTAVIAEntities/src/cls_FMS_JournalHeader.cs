@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using LANTAVIA.Enums;
 
 namespace LANTAVIA.Entities
@@ -8,6 +9,22 @@ namespace LANTAVIA.Entities
     /// </summary>
     public class cls_FMS_JournalHeader
     {
+        /// <summary>
+        /// Value looked up in NumField1 of the JOURNAL_TYPE parameter group.
+        /// </summary>
+        public enum eJournalTypeName
+        {
+            Adjustment = 1
+        }
+
+        /// <summary>
+        /// Value looked up in NumField1 of the JOURNAL_REVIEW_PROCESS_STATUS parameter group.
+        /// </summary>
+        public enum eReviewProcessStatusName
+        {
+            Follow = 1
+        }
+
         public long ID { get; set; }
         public YesNoType Active { get; set; } = YesNoType.Yes;
         public decimal Amount { get; set; }

@@ -21,8 +21,14 @@ namespace LANTAVIA.Entities
         public string Notes { get; set; } = "";
         public double NumField1 { get; set; }
         public double NumField10 { get; set; }
+        public double NumField2 { get; set; }
         public double NumField3 { get; set; }
         public double NumField4 { get; set; }
+        public double NumField5 { get; set; }
+        public double NumField6 { get; set; }
+        public double NumField7 { get; set; }
+        public double NumField8 { get; set; }
+        public double NumField9 { get; set; }
         public decimal SubTotal { get; set; }
         public string TextField1 { get; set; } = "";
         public string TextField5 { get; set; } = "";

@@ -15,7 +15,7 @@ namespace LANTAVIA.Entities
         public YesNoType FlagField1 { get; set; }
         public YesNoType FlagField2 { get; set; }
         public YesNoType FlagField3 { get; set; }
-        public cls_FMS_InvoiceSublines[] InvoiceSublines { get; set; } = Array.Empty<cls_FMS_InvoiceSublines>();
+        public cls_FMS_PreInvoiceSublines[] InvoiceSublines { get; set; } = Array.Empty<cls_FMS_PreInvoiceSublines>();
         public long LineID { get; set; }
         public string Notes { get; set; } = "";
         public double NumField1 { get; set; }

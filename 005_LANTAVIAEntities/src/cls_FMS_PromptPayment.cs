@@ -12,6 +12,10 @@ namespace LANTAVIA.Entities
         public long ID { get; set; }
         public cls_Address Address { get; set; } = new cls_Address();
         public long AddressID { get; set; }
+        /// <summary>
+        /// Printed by clsPrintPromptPayment, which reads _AdjustmentTypeCode, _AdjustmentTypeDesc and
+        /// Amount from each item; nothing in the code fills the list or names its item type.
+        /// </summary>
         public List<object> Adjustments { get; set; } = new List<object>();
         public double Amount { get; set; }
         public long BankAccountID { get; set; }

@@ -9,6 +9,7 @@ namespace LANTAVIA.Entities
     {
         public long ID { get; set; }
         public string CompBranch { get; set; } = "";
+        public long PNDTypeID { get; set; }
         public long TaxID { get; set; }
         public string WTFormNumber { get; set; } = "";
     }

@@ -31,12 +31,14 @@ namespace LANTAVIA.Entities
         public string _ChildBatchCardIDs { get; set; } = "";
         public bool _ChildHasAnyCompletions { get; set; }
         public bool _ChildIsNotScheduled { get; set; }
+        public int _ChildLevel { get; set; }
         public bool _HasChildren { get; set; }
         public bool _IsForecast { get; set; }
         public bool _MasterBatchLineNotScheduled { get; set; }
         public string _OrigNotes { get; set; } = "";
         public decimal _OrigQuantity { get; set; }
         public long _ParentBatchCardID { get; set; }
+        public string _TopBatchNumber { get; set; } = "";
         public string _TopMostMasterBatchNumber { get; set; } = "";
     }
 }

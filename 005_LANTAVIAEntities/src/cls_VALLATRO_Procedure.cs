@@ -20,6 +20,7 @@ namespace LANTAVIA.Entities
         public long LastUpdatedByID { get; set; }
         public string Notes { get; set; } = "";
         public double OverheadHours { get; set; }
+        public double UpdateProductCost { get; set; }
         public long WarehouseID { get; set; }
         public bool _MakeOldInactive { get; set; }
         public double _OrigHours { get; set; }
