@@ -31,5 +31,13 @@ Module Mod_Global
     Friend Enum EnumDatabaseType
         MS_Sql_Server = 2
     End Enum
+    ''' <summary>
+    ''' The kinds of entry the user control server writes to the system log, stored as the log's types.
+    ''' </summary>
+    Friend Enum LogType
+        [Event] = LogSystem.Mod_Global.eLogType.InformationLog
+        Message = LogSystem.Mod_Global.eLogType.WarningLog
+        [Error] = LogSystem.Mod_Global.eLogType.ErrorLog
+    End Enum
 
 End Module

@@ -9,6 +9,8 @@ Imports IniFile
 
     Public Sub New()
         MyBase.New()
+        ' An installer tool creates this class without running Main, so the globals it reads are set here.
+        If _IniFileProcessor Is Nothing Then Initialise()
 
         'This call is required by the Component Designer.
         InitializeComponent()

@@ -276,7 +276,7 @@ Friend Class UserControlServer
 
                                     sckServer.Send(Winsock.Winsock_Command.SendLoginSuccessful & sckServer.EndOfCommand & sckServer.SessionName & sckServer.EOT)
 
-                                    Dim typLogin As New LANTAVIA.Entities.cls_LoggedInUser
+                                    Dim typLogin As New cls_LoggedInUser
                                     typLogin.Username = aryRecord(0)
                                     typLogin.MachineName = aryRecord(3)
                                     typLogin.IPAddress = sckServer.RemoteHostIP
@@ -365,7 +365,7 @@ Friend Class UserControlServer
                                         .Send(Winsock.Winsock_Command.SuccessfulFastLogin & sckServer.EndOfCommand & sckServer.SessionName)
 
 
-                                        Dim typLogin As New LANTAVIA.Entities.cls_LoggedInUser
+                                        Dim typLogin As New cls_LoggedInUser
                                         typLogin.MachineName = aryRecord(3)
                                         typLogin.IPAddress = sckServer.RemoteHostIP
                                         typLogin.LoginTime = Now

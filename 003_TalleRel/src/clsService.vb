@@ -43,8 +43,10 @@ Public Class clsService
         ' another service to this process, change the following line to
         ' create a second service object.
         ServicesToRun = New System.ServiceProcess.ServiceBase() {New clsService}
-        ' For debugging purpose
-        If Environment.UserInteractive Then
+        ' For debugging purpose. Mono's Environment.UserInteractive is always False; there a service
+        ' is started by mono-service, so a process started as this program itself is interactive.
+        If Environment.UserInteractive OrElse (Type.GetType("Mono.Runtime") IsNot Nothing AndAlso
+                IO.Path.GetFileName(Environment.GetCommandLineArgs()(0)) = IO.Path.GetFileName(GetType(clsService).Assembly.Location)) Then
             Dim clsService As New clsService
             clsService.OnStart(Nothing)
             Console.WriteLine("Service started. Press ENTER to stop...")
@@ -73,7 +75,7 @@ Public Class clsService
 
             ' load INI file
             Dim objServer As New cls_ServerInfo
-            ' The web host port below comes from ServerPort in this INI data.
+            ' The web host listens on ServerIP and ServerPort of this INI data.
             _IniFileProcessor.LoadIniFile(objServer, False, False)
 
             ' NEW TECH - sadly, we have to make many changes for this.
@@ -81,7 +83,7 @@ Public Class clsService
                 ConfigureWebHostDefaults(
                     Sub(webBuilder As Microsoft.AspNetCore.Hosting.IWebHostBuilder)
                         webBuilder.UseStartup(Of Startup)()
-                        webBuilder.UseUrls(String.Format("http://0.0.0.0:{0}", objServer.ServerPort))
+                        webBuilder.UseUrls(String.Format("http://{0}:{1}", objServer.ServerIP, objServer.ServerPort))
                     End Sub).                                                                       ' the finish
                 Build()
 

@@ -54,7 +54,7 @@ Public Module Mod_GlobalVariables
                 Dim dtsDataset As DataSet = _
                         clsLanguage.Search_Language(typConnection, "WHERE ID = 1")
 
-                If typConnection.dbcConnector.DatasetIsEmpty(dtsDataset) = TrueFalseErrorType.True Then
+                If typConnection.dbcConnector.DatasetIsEmpty(dtsDataset) = TrueFalseErrorType.False Then
                     'Set the CultureInfo object
                     .Language.CurrentCulture = New CultureInfo(dtsDataset.Tables(0).Rows(0)("CultureInfoName").ToString, False)
                 End If
@@ -69,7 +69,7 @@ Public Module Mod_GlobalVariables
                 Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsFormats)
                     Case LANTAVIA.Enums.TrueFalseErrorType.Error
                         typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
-                    Case LANTAVIA.Enums.TrueFalseErrorType.True
+                    Case LANTAVIA.Enums.TrueFalseErrorType.False
 
                         For i As Integer = 0 To dtsFormats.Tables(0).Rows.Count - 1
                             With dtsFormats.Tables(0).Rows(i)
@@ -80,6 +80,12 @@ Public Module Mod_GlobalVariables
                         Next
 
                 End Select
+
+                ' The languages and the current and default language IDs that the screens read
+                ' from sysInfo.
+                clsLanguage.LoadSystemlanguages(sysInfo.Languages, typConnection)
+                sysInfo.CurrentLanguageID = .Language.CurrentLanguageID
+                sysInfo.DefaultLanguageID = .Language.DefaultLanguageID
             End With
 
         Catch ex As Exception
@@ -142,8 +148,8 @@ Public Module Mod_GlobalVariables
             Dim senderEmail As String = ""
             Dim receiverEmail As String = ""
 
-            senderEmail = clsParamVar.GetValue(typConnection, "SYS_PREFERENCES", ReturnTypes.RETURNTYPE_PARAM_STRING, "TEST_EMAIL_SENDER", ReturnTypes.RETURNTYPE_STRING, False, False).Trim
-            receiverEmail = clsParamVar.GetValue(typConnection, "SYS_PREFERENCES", ReturnTypes.RETURNTYPE_PARAM_STRING, "TEST_EMAIL_RECEIVER", ReturnTypes.RETURNTYPE_STRING, False, False).Trim
+            senderEmail = clsParamVar.GetValue(typConnection, "SYS_PREFERENCES", ReturnTypes.Code, "TEST_EMAIL_SENDER", ReturnTypes.ID, False, False).Trim
+            receiverEmail = clsParamVar.GetValue(typConnection, "SYS_PREFERENCES", ReturnTypes.Code, "TEST_EMAIL_RECEIVER", ReturnTypes.ID, False, False).Trim
 
             ' Blank parameters keep the sender and receiver already set.
             If Not senderEmail = "" Then
@@ -154,14 +160,14 @@ Public Module Mod_GlobalVariables
             End If
             ' Only the SMS receiver honours bForceReloadParam. A blank value falls back to the
             ' parameter's description.
-            clsTestingMode.SMSReceiver = clsParamVar.GetValue(typConnection, "SYS_PREFERENCES", ReturnTypes.RETURNTYPE_PARAM_STRING, "TEST_SMS_RECEIVER", ReturnTypes.RETURNTYPE_STRING_WITH_FORCERELOAD_PARAM, bForceReloadParam, False).Trim
+            clsTestingMode.SMSReceiver = clsParamVar.GetValue(typConnection, "SYS_PREFERENCES", ReturnTypes.Code, "TEST_SMS_RECEIVER", ReturnTypes.ID, bForceReloadParam, False).Trim
             If String.IsNullOrEmpty(clsTestingMode.SMSReceiver) Then
                 clsTestingMode.SMSReceiver = (typConnection.prmParameters.GetParamID("SYS_PREFERENCES", SearchParam_Types.SEARCHPARAM_STRING, "TEST_SMS_RECEIVER", SearchParam_SortByTypes.SORT_STRING_PARAMDESCRIPTION)).Trim
             End If
             Dim strColour As String = ""
             ' Green is used when TEST_SERVER_INFO_COLOUR is blank.
             Dim foreColour As Color = Color.Green
-            strColour = clsParamVar.GetValue(typConnection, "SYS_PREFERENCES", ReturnTypes.RETURNTYPE_PARAM_STRING, "TEST_SERVER_INFO_COLOUR", ReturnTypes.RETURNTYPE_STRING, False, False).Trim
+            strColour = clsParamVar.GetValue(typConnection, "SYS_PREFERENCES", ReturnTypes.Code, "TEST_SERVER_INFO_COLOUR", ReturnTypes.ID, False, False).Trim
             If Not strColour = "" Then
                 foreColour = clsCommonFunctions.GetColour(strColour, typConnection)
             End If

@@ -323,14 +323,14 @@ Public Class SupplierProductPricing
                     iEnumTypeID =
                         CType(clsParamVar.GetNumericValue(_typConnection,
                                                         "PRICING_TABLE",
-                                                        ReturnTypes.Value,
+                                                        ReturnTypes.ID,
                                                         paramdetail.GetNumfield(k + 1),
-                                                        ReturnTypes.EnumTypeID, False, False), Long)
+                                                        ReturnTypes.ID, False, False), Long)
                     'get the type of this enumerated value to add to the list of pricing types.
                     'Based on the type found for this enumeration, add this type to the list.
                     iValueType = CInt(clsParamVar.GetEnum(_typConnection,
                                                         "PRICING_TABLE_TYPE_ENUM",
-                                                        iEnumTypeID, ReturnTypes.EnumTypeID, False))
+                                                        iEnumTypeID, ReturnTypes.NumField1, False))
                     lstValueTypes.Add(iValueType)
 
                 Else

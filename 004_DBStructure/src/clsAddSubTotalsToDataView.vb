@@ -53,13 +53,13 @@ Public Class clsAddSubtotalsToDataView
             ' param value holds the columns to sum, the field code holds the location, and
             ' ExtraInfo, ExtraInfo2 and ExtraInfo3 hold the group, sub-group and special sort
             ' columns.
-            Dim sColumnsToAdd As String = clsParamVar.GetValue(typConnection, "LIST_OF_COLUMNS_FOR_ADD_COLUMNS_TO_SUBTOTAL", LANTAVIA.Enums.ReturnTypes.rtSAV_FieldDefaultCode, sLstOfColumnsCode, LANTAVIA.Enums.ReturnTypes.rtSAV_FieldParamValue, False, False)
+            Dim sColumnsToAdd As String = clsParamVar.GetValue(typConnection, "LIST_OF_COLUMNS_FOR_ADD_COLUMNS_TO_SUBTOTAL", LANTAVIA.Enums.ReturnTypes.Code, sLstOfColumnsCode, LANTAVIA.Enums.ReturnTypes.NumField1, False, False)
             ColumnsToAdd = GenerateColumnListFromCommaSeparatedList(sColumnsToAdd)
 
-            enmSubTotalLocation = clsParamVar.GetValue(typConnection, "LIST_OF_COLUMNS_FOR_ADD_COLUMNS_TO_SUBTOTAL", LANTAVIA.Enums.ReturnTypes.rtSAV_FieldDefaultCode, sLstOfColumnsCode, LANTAVIA.Enums.ReturnTypes.rtSAV_FieldCode, False, False)
-            sColumnToGroupBy = clsParamVar.GetValue(typConnection, "LIST_OF_COLUMNS_FOR_ADD_COLUMNS_TO_SUBTOTAL", LANTAVIA.Enums.ReturnTypes.rtSAV_FieldDefaultCode, sLstOfColumnsCode, LANTAVIA.Enums.ReturnTypes.rtSAV_ExtraInfo, False, False)
-            sSubColumnToGroupBy = clsParamVar.GetValue(typConnection, "LIST_OF_COLUMNS_FOR_ADD_COLUMNS_TO_SUBTOTAL", LANTAVIA.Enums.ReturnTypes.rtSAV_FieldDefaultCode, sLstOfColumnsCode, LANTAVIA.Enums.ReturnTypes.rtSAV_ExtraInfo2, False, False)
-            sSpecialSortColumn = clsParamVar.GetValue(typConnection, "LIST_OF_COLUMNS_FOR_ADD_COLUMNS_TO_SUBTOTAL", LANTAVIA.Enums.ReturnTypes.rtSAV_FieldDefaultCode, sLstOfColumnsCode, LANTAVIA.Enums.ReturnTypes.rtSAV_ExtraInfo3, False, False)
+            enmSubTotalLocation = clsParamVar.GetValue(typConnection, "LIST_OF_COLUMNS_FOR_ADD_COLUMNS_TO_SUBTOTAL", LANTAVIA.Enums.ReturnTypes.Code, sLstOfColumnsCode, LANTAVIA.Enums.ReturnTypes.Code, False, False)
+            sColumnToGroupBy = clsParamVar.GetValue(typConnection, "LIST_OF_COLUMNS_FOR_ADD_COLUMNS_TO_SUBTOTAL", LANTAVIA.Enums.ReturnTypes.Code, sLstOfColumnsCode, LANTAVIA.Enums.ReturnTypes.ID, False, False)
+            sSubColumnToGroupBy = clsParamVar.GetValue(typConnection, "LIST_OF_COLUMNS_FOR_ADD_COLUMNS_TO_SUBTOTAL", LANTAVIA.Enums.ReturnTypes.Code, sLstOfColumnsCode, LANTAVIA.Enums.ReturnTypes.ID, False, False)
+            sSpecialSortColumn = clsParamVar.GetValue(typConnection, "LIST_OF_COLUMNS_FOR_ADD_COLUMNS_TO_SUBTOTAL", LANTAVIA.Enums.ReturnTypes.Code, sLstOfColumnsCode, LANTAVIA.Enums.ReturnTypes.ID, False, False)
         Catch ex As Exception
             typConnection.chlHandler().Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
@@ -393,7 +393,7 @@ Public Class clsAddSubtotalsToDataView
     ''' <remarks></remarks>
     Public Shared Sub ColourSubTotalRows(ByVal dgListing As XtraDBGrid, ByVal sColourParamCode As String, ByVal eRowName As LANTAVIA.Enums.enumRowName, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars)
         Try
-            Dim sColour As String = clsParamVar.GetValue(typConnection, "LANTAVIA_SYSTEM_COLOUR", LANTAVIA.Enums.ReturnTypes.rtSAV_FieldDefaultCode, sColourParamCode, LANTAVIA.Enums.ReturnTypes.rtSAV_ExtraInfo, False, False)
+            Dim sColour As String = clsParamVar.GetValue(typConnection, "LANTAVIA_SYSTEM_COLOUR", LANTAVIA.Enums.ReturnTypes.Code, sColourParamCode, LANTAVIA.Enums.ReturnTypes.ID, False, False)
 
             dgListing.ColourRows = True
             dgListing.ColourField = "ColourCode"

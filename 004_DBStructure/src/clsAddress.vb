@@ -264,7 +264,7 @@ Public Class clsAddress
             Dim dstAddress As DataSet
             Dim bDoNotAutomaticallyGeocode As Boolean = False
 
-            bDoNotAutomaticallyGeocode = (Val(varDefault.GetValue("DO_NOT_AUTOMATICALLY_GEOCODE", EnumReturnValue.Value)) = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.Value))
+            bDoNotAutomaticallyGeocode = (Val(varDefault.GetValue("DO_NOT_AUTOMATICALLY_GEOCODE", EnumReturnValue.Value)) = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.ID))
 
             typAddress.Address = clsCommonFunctions.StripTrailingEnter(typAddress.Address, typConnection)
 

@@ -284,7 +284,7 @@ Public Class clsAutoManifest
                             '  but we are generating tasks off the physical position there not the enum_tracking position.
                             '  So a consignemnt can be assigned to a pickup task and have status 0 (pickup) but its tracking status may be enum_tracking_status.inwarehouse
                             Dim sConSTatus As String =
-                                clsParamVar.GetEnum(typConnection, "TRACKING_STATUS", mlRow("LineStatusID"), LANTAVIA.Enums.ReturnTypes.ValueAsString)
+                                clsParamVar.GetEnum(typConnection, "TRACKING_STATUS", mlRow("LineStatusID"), LANTAVIA.Enums.ReturnTypes.NumField1)
                             Select Case CType(mlRow("ManifestType"), e_ManifestType)
                                 Case e_ManifestType.emtDelivery
                                     conDetails.OnManifestID = 0
@@ -411,7 +411,7 @@ Public Class clsAutoManifest
 
                 ' cns88820 - moved to add to existing manifest
                 Dim eStatus As Long =
-                    clsParamVar.GetID(typConnection, "MANIFEST_STATUS", 0, LANTAVIA.Enums.ReturnTypes.Enum_Type)
+                    clsParamVar.GetID(typConnection, "MANIFEST_STATUS", 0, LANTAVIA.Enums.ReturnTypes.NumField1)
 
                 Dim bAddManifestsToExisting As Boolean = False
                 If clsDefVar.GetValue_DefaultValue("ADD_TO_EXISTING_MANIFEST") = clsYesNoVar.Yes(typConnection) Then
@@ -694,7 +694,7 @@ ExitPoint:
             Else
 
                 typConDetails.eCommonLocationRefType =
-                        CType(clsParamVar.GetEnum(typConnection, "TRACKING_LOCATION", lstLocationReferenceTypeIDs.First, LANTAVIA.Enums.ReturnTypes.Enum_Type), e_LocationReferenceType)
+                        CType(clsParamVar.GetEnum(typConnection, "TRACKING_LOCATION", lstLocationReferenceTypeIDs.First, LANTAVIA.Enums.ReturnTypes.NumField1), e_LocationReferenceType)
 
                 ' I want a list of all tracking plans child records associated with 
                 ' that common current location

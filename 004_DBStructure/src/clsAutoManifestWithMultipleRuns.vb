@@ -140,8 +140,8 @@ Public Class clsAutoManifestWithMultipleRuns
                         ' The last matching line decides the manifest type, depot and drop
                         ' sequence. Receiver lines count only when they are at the
                         ' consignment's delivery depot.
-                        Select Case clsParamVar.GetEnum(typConnection, "TRACKING_LOCATION", cpline.LocationReferenceTypeID, ReturnTypes.ID_NUMBERFIELD, False)
-                            Case e_TRACKING_LOCATION.SENDER
+                        Select Case clsParamVar.GetEnum(typConnection, "TRACKING_LOCATION", cpline.LocationReferenceTypeID, ReturnTypes.NumField1, False)
+                            Case e_TrackingLocation.Sender
                                 typConsign.eManifestType = e_ManifestType.PICKUP
                                 typConsign.DepotID = cpline.LocationReferenceID
                                 typConsign.DropSequence = typConsign.SenderDropSequence
@@ -154,7 +154,7 @@ Public Class clsAutoManifestWithMultipleRuns
                                 Else
                                     lstCPs.Add(cpline)
                                 End If
-                            Case e_TRACKING_LOCATION.RECEIVER
+                            Case e_TrackingLocation.Receiver
                                 If cpline.LocationReferenceID = typConsign.DeliveryDepotID Then
                                     lstCPs.Add(cpline)
                                     typConsign.eManifestType = e_ManifestType.DELIVERY
@@ -428,7 +428,7 @@ Public Class clsAutoManifestWithMultipleRuns
                         ' Get empty manifest without print count already created for the selected date
                         typEndDel = clsTMS_Manifest.GetTMS_Manifest(sManifestWherePhrase & " AND DateEntered > " & typConnection.dbcConnector.Date2SQL(dtManifestEnteredDate) _
                           & " AND DateEntered < " & typConnection.dbcConnector.Date2SQL(dtManifestEnteredDate.AddDays(1)) & " AND StatusID = " _
-                          & clsParamVar.GetID(typConnection, "MANIFEST_STATUS", 0, ReturnTypes.ID_NUMBERFIELD, False) & " AND PickListPrintCount = 0 " _
+                          & clsParamVar.GetID(typConnection, "MANIFEST_STATUS", 0, ReturnTypes.NumField1, False) & " AND PickListPrintCount = 0 " _
                           & " ORDER BY ID DESC ", typConnection, True)
                     End If
 

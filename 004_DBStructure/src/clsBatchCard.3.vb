@@ -77,9 +77,9 @@ Partial Public Class clsBatchCard
                     ' Message 21 is for plans that total more than the batch quantity, and message
                     ' 22 for plans that total less.
                     If Convert.ToDouble(gcmlFunction.RoundNumber(sum, 3)) > typBatchCard.Quantity Then
-                        dr = typConnection.chlHandler.MLMsg_Handler("clsBatchCard_21", , MsgBoxStyle.Critical + MsgBoxStyle.YesNo + MsgBoxStyle.Question)
+                        dr = typConnection.chlHandler.MLMsg_Handler("clsBatchCard_21", MsgBoxStyle.Critical + MsgBoxStyle.YesNo + MsgBoxStyle.Question)
                     ElseIf Convert.ToDouble(gcmlFunction.RoundNumber(sum, 3)) < typBatchCard.Quantity Then
-                        dr = typConnection.chlHandler.MLMsg_Handler("clsBatchCard_22", , MsgBoxStyle.Critical + MsgBoxStyle.YesNo + MsgBoxStyle.Question)
+                        dr = typConnection.chlHandler.MLMsg_Handler("clsBatchCard_22", MsgBoxStyle.Critical + MsgBoxStyle.YesNo + MsgBoxStyle.Question)
                     End If
 
                     If dr = MsgBoxResult.Yes Then

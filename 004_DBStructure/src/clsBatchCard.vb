@@ -20,7 +20,7 @@ Partial Public Class clsBatchCard
             Dim strCapacityUOMCode As String
             Dim decParentWastage As Decimal = 0
             ' The capacity UOM code is used only in the breach message.
-            strCapacityUOMCode = clsParamVar.GetValue(typConnection, "UNIT_OF_MEASURE", ReturnTypes.CodeOnly, typFMWC.CapacityUOMID, ReturnTypes.ID, False, False)
+            strCapacityUOMCode = clsParamVar.GetValue(typConnection, "UNIT_OF_MEASURE", ReturnTypes.Code, typFMWC.CapacityUOMID, ReturnTypes.ID, False, False)
 
             ' The breach test runs on the parent card's formula quantity. decBatchQuantity is only
             ' stored as OrigQty.

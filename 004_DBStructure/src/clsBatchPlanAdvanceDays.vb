@@ -53,39 +53,39 @@ Public Class clsBatchPlanAdvanceDays
             End If
 
             'Translations
-            _sFinishedGoods = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.ePARAM_NAME, "Finished Goods", LANTAVIA.Enums.SearchParam_SortByTypes.ePARAM_ID)
+            _sFinishedGoods = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.ePARAM_NAME, "Finished Goods", LANTAVIA.Enums.SearchParam_SortByTypes.ID)
             ' An empty lookup result falls back to the English name, so descriptions are never
             ' blank for a known group.
             If _sFinishedGoods = "" Then
                 _sFinishedGoods = "Finished Goods"
             End If
 
-            _sRawMaterials = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.ePARAM_NAME, "Raw Materials", LANTAVIA.Enums.SearchParam_SortByTypes.ePARAM_ID)
+            _sRawMaterials = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.ePARAM_NAME, "Raw Materials", LANTAVIA.Enums.SearchParam_SortByTypes.ID)
             If _sRawMaterials = "" Then
                 _sRawMaterials = "Raw Materials"
             End If
 
-            _sPackaging = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.ePARAM_NAME, "Packaging materials", LANTAVIA.Enums.SearchParam_SortByTypes.ePARAM_ID)
+            _sPackaging = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.ePARAM_NAME, "Packaging materials", LANTAVIA.Enums.SearchParam_SortByTypes.ID)
             If _sPackaging = "" Then
                 _sPackaging = "Packaging materials"
             End If
 
-            _sPrePacks = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.ePARAM_NAME, "Pre Packaged items", LANTAVIA.Enums.SearchParam_SortByTypes.ePARAM_ID)
+            _sPrePacks = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.ePARAM_NAME, "Pre Packaged items", LANTAVIA.Enums.SearchParam_SortByTypes.ID)
             If _sPrePacks = "" Then
                 _sPrePacks = "Pre Packaged items"
             End If
 
-            _sBlend = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.ePARAM_NAME, "Blends", LANTAVIA.Enums.SearchParam_SortByTypes.ePARAM_ID)
+            _sBlend = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.ePARAM_NAME, "Blends", LANTAVIA.Enums.SearchParam_SortByTypes.ID)
             If _sBlend = "" Then
                 _sBlend = "Blends"
             End If
 
-            _sPreWeigh = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.ePARAM_NAME, "Pre-Weighs", LANTAVIA.Enums.SearchParam_SortByTypes.ePARAM_ID)
+            _sPreWeigh = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.ePARAM_NAME, "Pre-Weighs", LANTAVIA.Enums.SearchParam_SortByTypes.ID)
             If _sPreWeigh = "" Then
                 _sPreWeigh = "Pre-Weighs"
             End If
 
-            _sQATestInterval = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.ePARAM_NAME, "Quality Assurance test interval", LANTAVIA.Enums.SearchParam_SortByTypes.ePARAM_ID)
+            _sQATestInterval = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.ePARAM_NAME, "Quality Assurance test interval", LANTAVIA.Enums.SearchParam_SortByTypes.ID)
             If _sQATestInterval = "" Then
                 _sQATestInterval = "Quality Assurance test interval"
             End If

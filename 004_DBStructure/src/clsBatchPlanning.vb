@@ -310,10 +310,10 @@ Public Class clsBatchPlanning
     ''' </summary>
     Private Sub InitNewInstance(typConnection As IConnectionVars)
         Try
-            _lMasterBatch_RecLockType = clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", 155, ReturnTypes.DescAbbrev, False)
-            _lBatchCard_RecLockType = clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", 105, ReturnTypes.DescAbbrev, False)
-            _lWorkCentreBusyScheduling_RecLockType = clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", 177, ReturnTypes.DescAbbrev, False)
-            _lWorkCentreEdit_RecLockType = clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", 95, ReturnTypes.DescAbbrev, False)
+            _lMasterBatch_RecLockType = clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", 155, ReturnTypes.NumField1, False)
+            _lBatchCard_RecLockType = clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", 105, ReturnTypes.NumField1, False)
+            _lWorkCentreBusyScheduling_RecLockType = clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", 177, ReturnTypes.NumField1, False)
+            _lWorkCentreEdit_RecLockType = clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", 95, ReturnTypes.NumField1, False)
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try

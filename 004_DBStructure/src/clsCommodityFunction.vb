@@ -27,7 +27,7 @@ Public Class clsCommodityFunction
 
 
                 'call function to return commodity details
-                Dim lFlagField2 As Long = CLng(Val(typCommodityVar.GetCommodity(lLatestCommodityID, ReturnTypes.ReturnTypeDestinationCommodityID).ToString))
+                Dim lFlagField2 As Long = CLng(Val(typCommodityVar.GetCommodity(lLatestCommodityID, ReturnTypes.FlagField2).ToString))
                 If lFlagField2 > 0 Then
                     bLooping = True
                     If lLatestCommodityID = lFlagField2 Then bLooping = False
@@ -40,12 +40,12 @@ Public Class clsCommodityFunction
             ' sCommodityCode is neither used nor updated.
             If lCommodityID <> lLatestCommodityID Then
                 typChargeableCommodityDetail.ChargeableCommodityID = lLatestCommodityID
-                typChargeableCommodityDetail.ChargeableCommodityCode = typCommodityVar.GetCommodity(lLatestCommodityID, ReturnTypes.ReturnTypeCode)
+                typChargeableCommodityDetail.ChargeableCommodityCode = typCommodityVar.GetCommodity(lLatestCommodityID, ReturnTypes.Code)
             Else
                 typChargeableCommodityDetail.ChargeableCommodityID = lCommodityID
                 ' Without a redirect the caller's code is kept when given. If it is empty, the
                 ' code is looked up and written back through ByRef.
-                If sCommodityCode = "" Then sCommodityCode = typCommodityVar.GetCommodity(lLatestCommodityID, ReturnTypes.ReturnTypeCode)
+                If sCommodityCode = "" Then sCommodityCode = typCommodityVar.GetCommodity(lLatestCommodityID, ReturnTypes.Code)
                 typChargeableCommodityDetail.ChargeableCommodityCode = sCommodityCode
             End If
 

@@ -638,9 +638,9 @@ Partial Public Class clsCommonFunctions
 
             ' The format text, page height and page width all come from the same parameter entry,
             ' named by sTextToPDFParamFormat.
-            Dim sTextToPDFFormat As String = clsParamVar.GetValue(typConnection, "TEXT_TO_PDF_PRINT_FORMAT", ReturnTypes.dataItem, sTextToPDFParamFormat, ReturnTypes.listOfFields, True, False)
-            Dim sPageHeight As String = clsParamVar.GetValue(typConnection, "TEXT_TO_PDF_PRINT_FORMAT", ReturnTypes.dataItem, sTextToPDFParamFormat, ReturnTypes.ItemCode1, True, False)
-            Dim sPageWidth As String = clsParamVar.GetValue(typConnection, "TEXT_TO_PDF_PRINT_FORMAT", ReturnTypes.dataItem, sTextToPDFParamFormat, ReturnTypes.ItemCode2, True, False)
+            Dim sTextToPDFFormat As String = clsParamVar.GetValue(typConnection, "TEXT_TO_PDF_PRINT_FORMAT", ReturnTypes.Code, sTextToPDFParamFormat, ReturnTypes.ID, True, False)
+            Dim sPageHeight As String = clsParamVar.GetValue(typConnection, "TEXT_TO_PDF_PRINT_FORMAT", ReturnTypes.Code, sTextToPDFParamFormat, ReturnTypes.Code, True, False)
+            Dim sPageWidth As String = clsParamVar.GetValue(typConnection, "TEXT_TO_PDF_PRINT_FORMAT", ReturnTypes.Code, sTextToPDFParamFormat, ReturnTypes.Code, True, False)
 
             ' A missing height or width falls back to 297 by 200. WrapText measures these in
             ' millimetres.

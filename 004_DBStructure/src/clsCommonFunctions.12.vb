@@ -361,14 +361,6 @@ Partial Public Class clsCommonFunctions
     ' 24/04/2014
     ' BR:2129
     ' This function returns the local IP address.
-    Public Enum enumIPAddressType
-        ''' <summary>
-        ''' These values are combined as bit flags. 3 (IPv4 Or IPv6) asks for both addresses.
-        ''' </summary>
-        SysPrefDefault = 0  'Retrieve from System Preferences  (eType=0)
-        IPv4 = 1            'Local IPv4 address           (eType=1)
-        IPv6 = 2            'Local IPv6 address           (eType=2)
-    End Enum
     Public Shared Function GetLocalIPAddress(typConnection As IConnectionVars, Optional eType As enumIPAddressType = enumIPAddressType.SysPrefDefault) As String
         Dim sIPAddress As String = ""
         Try
@@ -376,7 +368,7 @@ Partial Public Class clsCommonFunctions
             If eType = enumIPAddressType.SysPrefDefault Then
                 ' Val returns 0 for an empty or non-numeric parameter, which lands on
                 ' SysPrefDefault.
-                Dim eTypeDefault As enumIPAddressType = Val(clsParamVar.GetValue(typConnection, "SYS_PREFERENCES", ReturnTypes.Paramvar_Numeric, "LOG_IP_ADDRESS_TYPE", ReturnTypes.NumField1, False, False).ToString())
+                Dim eTypeDefault As enumIPAddressType = Val(clsParamVar.GetValue(typConnection, "SYS_PREFERENCES", ReturnTypes.Code, "LOG_IP_ADDRESS_TYPE", ReturnTypes.NumField1, False, False).ToString())
                 'LANTAVIA_3_37989 - If Default IP address is empty in parameter or 0 then set both IP4(1) and IP6(2)    'LANTAVIA_3_37989
                 If eTypeDefault = enumIPAddressType.SysPrefDefault Then eTypeDefault = enumIPAddressType.IPv4 Or enumIPAddressType.IPv6
                 eType = eTypeDefault
@@ -546,8 +538,8 @@ Partial Public Class clsCommonFunctions
         Try
             ' Two-step lookup. The UOM param's NumField1 holds the ID of a UOM_TYPE param, whose
             ' NumField1 is the type.
-            Dim lParamID As Long = Val(clsParamVar.GetValue(typConnection, "UNIT_OF_MEASURE", Enums.ReturnTypes.Param_Param, lUOMID, Enums.ReturnTypes.NumField1).ToString())
-            Return Val(clsParamVar.GetValue(typConnection, "UOM_TYPE", Enums.ReturnTypes.Param_Param, lParamID, Enums.ReturnTypes.NumField1).ToString())
+            Dim lParamID As Long = Val(clsParamVar.GetValue(typConnection, "UNIT_OF_MEASURE", Enums.ReturnTypes.ID, lUOMID, Enums.ReturnTypes.NumField1).ToString())
+            Return Val(clsParamVar.GetValue(typConnection, "UOM_TYPE", Enums.ReturnTypes.ID, lParamID, Enums.ReturnTypes.NumField1).ToString())
         Catch ex As Exception
             ' There is no Return after the catch, so an error gives the enum's zero value.
             typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)

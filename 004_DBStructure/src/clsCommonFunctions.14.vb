@@ -463,7 +463,7 @@ Partial Public Class clsCommonFunctions
 	Public Shared Function GetImagingFormat(lImageFormatID As Long, typConnection As LANTAVIA.Interfaces.IConnectionVars) As ImageFormat
 		Dim imgf As ImageFormat = ImageFormat.Bmp
 		' IDs that resolve to no known format fall back to Bmp.
-		Select Case clsParamVar.GetEnum(typConnection, "IMAGE_FORMAT", lImageFormatID, LANTAVIA.Enums.ReturnTypes.e_notext, False)
+		Select Case clsParamVar.GetEnum(typConnection, "IMAGE_FORMAT", lImageFormatID, LANTAVIA.Enums.ReturnTypes.NumField1, False)
 			Case LANTAVIA.Enums.EImageFormat.Jpeg
 				imgf = ImageFormat.Jpeg
 			Case LANTAVIA.Enums.EImageFormat.Gif

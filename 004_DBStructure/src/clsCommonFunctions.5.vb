@@ -118,7 +118,7 @@ Partial Public Class clsCommonFunctions
             Dim enParam As cls_Param
             enParam = clsParamVar.GetClass(typConnection,
                                             "AUTO_NUMBER",
-                                            ReturnTypes.P_Param,
+                                            ReturnTypes.Code,
                                             sAutoNumber,
                                             False)
             ' If loading the parameter fails, this function returns Nothing because the result is
@@ -151,7 +151,7 @@ Partial Public Class clsCommonFunctions
             'Get AUTO_NUMBER parameter
             enParam = clsParamVar.GetClass(typConnection,
                                            "AUTO_NUMBER",
-                                           ReturnTypes.P_Param,
+                                           ReturnTypes.Code,
                                            sAutoNumber,
                                            False)
             ' The AUTO_NUMBER parameter supplies NumField1 as the series length, NumField2 as the
@@ -468,7 +468,7 @@ Partial Public Class clsCommonFunctions
 
             ' With the LANGCOMBO flag off, only the default column is returned and sMLTable is not
             ' referenced.
-            If Not clsParamVar.GetFlag(typConnection, "SYS_PREFERENCES", ReturnTypes.P_Param, "LANGCOMBO", ReturnTypes.P_Flag1, False) Then
+            If Not clsParamVar.GetFlag(typConnection, "SYS_PREFERENCES", ReturnTypes.Code, "LANGCOMBO", ReturnTypes.FlagField1, False) Then
                 GetSQL_MLField = "[" & sDefaultTable & "].[" & sFieldName & "] " & sAlias
                 Exit Function
             End If

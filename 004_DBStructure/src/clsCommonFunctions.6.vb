@@ -283,7 +283,7 @@ Partial Public Class clsCommonFunctions
             typConnection.prmParameters.CentralHandler = chlHandler
 
             '--- Get Language Change
-            If Not clsParamVar.GetFlag(typConnection, "SYS_PREFERENCES", LANTAVIA.Enums.ReturnTypes.Code, "LANGCOMBO", LANTAVIA.Enums.ReturnTypes.HiddenValue, False) Then
+            If Not clsParamVar.GetFlag(typConnection, "SYS_PREFERENCES", LANTAVIA.Enums.ReturnTypes.Code, "LANGCOMBO", LANTAVIA.Enums.ReturnTypes.FlagField1, False) Then
                 bIsML = False
             End If
 
@@ -443,7 +443,7 @@ Partial Public Class clsCommonFunctions
                 ' With no criterion entered, both code and description are set to the ID of the
                 ' given translation parameter. Otherwise the text box's selected code and
                 ' description are copied.
-                sTestID = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.ParamCode, sAssignTranslation, LANTAVIA.Enums.SearchParam_SortByTypes.ParamCode)
+                sTestID = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.Code_EqualTo, sAssignTranslation, LANTAVIA.Enums.SearchParam_SortByTypes.Code)
 
                 sAssignCode = sTestID
                 sAssignDesc = sTestID
@@ -765,7 +765,7 @@ Partial Public Class clsCommonFunctions
 
             Dim sParamHidden As String = ""
 
-            sParamHidden = typConnection.prmParameters.GetParamID("LANTAVIA_SYSTEM_COLOUR", LANTAVIA.Enums.SearchParam_Types.ParamCode, sParamCode, LANTAVIA.Enums.SearchParam_SortByTypes.HiddenValue)
+            sParamHidden = typConnection.prmParameters.GetParamID("LANTAVIA_SYSTEM_COLOUR", LANTAVIA.Enums.SearchParam_Types.Code_EqualTo, sParamCode, LANTAVIA.Enums.SearchParam_SortByTypes.HiddenValue)
 
             ' A blank system colour parameter falls back to the caller's default colour string.
             If sParamHidden = "" Then

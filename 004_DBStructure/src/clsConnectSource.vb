@@ -23,10 +23,10 @@ Public Class clsConnectSource
 			Connection = typConnection
 			' API_TYPE turns the enum into a numeric id, and that id selects the matching URL
 			' in API_KEYS.
-			Dim APITypeValue As Long = CLng(clsParamVar.GetValue(Connection, "API_TYPE", ReturnTypes.Multiple, enumAPIType.ConnectSource, ReturnTypes.Numeric, False, False))
-			AuthenticationURL = clsParamVar.GetValue(Connection, "API_KEYS", ReturnTypes.Multiple, APITypeValue, ReturnTypes.SingleValue, False, False)
-			APITypeValue = CLng(clsParamVar.GetValue(Connection, "API_TYPE", ReturnTypes.Multiple, enumAPIType.ConnectSourceAssetData, ReturnTypes.Numeric, False, False))
-			AssetDataURL = clsParamVar.GetValue(Connection, "API_KEYS", ReturnTypes.Multiple, APITypeValue, ReturnTypes.SingleValue, False, False)
+			Dim APITypeValue As Long = CLng(clsParamVar.GetValue(Connection, "API_TYPE", ReturnTypes.NumField1, enumAPIType.ConnectSource, ReturnTypes.NumField1, False, False))
+			AuthenticationURL = clsParamVar.GetValue(Connection, "API_KEYS", ReturnTypes.NumField1, APITypeValue, ReturnTypes.NumField1, False, False)
+			APITypeValue = CLng(clsParamVar.GetValue(Connection, "API_TYPE", ReturnTypes.NumField1, enumAPIType.ConnectSourceAssetData, ReturnTypes.NumField1, False, False))
+			AssetDataURL = clsParamVar.GetValue(Connection, "API_KEYS", ReturnTypes.NumField1, APITypeValue, ReturnTypes.NumField1, False, False)
 
 			' A missing URL is only recorded, so the object is still created.
 			If AuthenticationURL = "" Or AssetDataURL = "" Then

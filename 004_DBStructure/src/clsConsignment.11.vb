@@ -25,7 +25,7 @@ Imports DBSystComs = LANTAVIA.Components.SystEvents.clsCommunications
 Imports DBSysEvents = LANTAVIA.Components.SystEvents.clsSystemEvents
 Imports DBAudit = DBStructure.clsAuditLog
 Imports DBPayments = DBStructure.clsCNPayments
-Imports ICSFORMS = CommonLibrary.clsLANTAVIAForms
+Imports ICSFORMS = DBStructure.clsLANTAVIAForms
 Imports LANTAVIAPrinting = CommonLibrary.clsPrinting
 Imports LANTAVIAVersion = CommonLibrary.clsVersioning
 Imports DBDepot = DBStructure.clsDepot
@@ -73,7 +73,7 @@ Imports CommonLibrary.clsSelectForms.SearchControlTypes
 Imports System.Reflection
 Imports CommonLibrary
 Partial Public Class clsConsignment
-    Inherits AdvancedTextBox.iGetDetails
+    Implements AdvancedTextBox.iGetDetails
 
 #Region "Label Printing Feedback"
 
@@ -89,7 +89,7 @@ Partial Public Class clsConsignment
             Dim typCopy As ICSFORMS.CopyDetail
 
             'Only use multi copy printing when the consignment defaults say the system uses it.
-            If get__typConsignmentDefaults(typConnection).GetValue_DefaultValue("CN_MULTIPLECOPIES") = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.Long_Total) Then
+            If get__typConsignmentDefaults(typConnection).GetValue_DefaultValue("CN_MULTIPLECOPIES") = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.ID) Then
 
                 dataSetCopies = typConnection.prmParameters.GetParamDataset("CONSIGNMENT_COPIES", True, True)
                 If typConnection.dbcConnector.DatasetIsEmpty(dataSetCopies) = TrueFalseErrorType.Err_Occured Then
@@ -287,7 +287,7 @@ Partial Public Class clsConsignment
         Try
             Dim typParam As cls_Param
 
-            typParam = ParamGeneral.GetClass(typConnection, "SYS_PREFERENCES", ReturnTypes.Param_Short, "CN_DELIVERDAYS", False)
+            typParam = ParamGeneral.GetClass(typConnection, "SYS_PREFERENCES", ReturnTypes.Code, "CN_DELIVERDAYS", False)
             If typParam.FlagField1 = YesNoType.Yes Then
                 GetDeliveryDays = typParam.NumField1
             Else
@@ -303,7 +303,7 @@ Partial Public Class clsConsignment
     ''' </summary>
     Public Shared Function GetWorkingDays(typConnection As IConnectionVars) As Integer
         Try
-            GetWorkingDays = ParamGeneral.GetValue(typConnection, "SYS_PREFERENCES", ReturnTypes.Param_Short, "CN_NUM_WORKING_DAYS", ReturnTypes.Integer_Total, False, False)
+            GetWorkingDays = ParamGeneral.GetValue(typConnection, "SYS_PREFERENCES", ReturnTypes.Code, "CN_NUM_WORKING_DAYS", ReturnTypes.NumField1, False, False)
             ' If GetValue throws, this line never runs and the function returns 0, not 5.
             If GetWorkingDays = 0 Then GetWorkingDays = 5
             Exit Function
@@ -591,7 +591,7 @@ Partial Public Class clsConsignment
 
             ' Any non-zero length counts as True. Notes being Nothing throws here, is reported,
             ' and the result stays False.
-            If CBool(typDebtor.Notes.Length) AndAlso clsSystemPreferences.GetSystemPreferences_ReturnYesNo(clsSystemPreferencesCode.Consignment_Debtor_Notes, ReturnTypes.System_Preference_Entry, typConnection) = YesNoType.Yes Then
+            If CBool(typDebtor.Notes.Length) AndAlso clsSystemPreferences.GetSystemPreferences_ReturnYesNo(clsSystemPreferencesCode.Consignment_Debtor_Notes, ReturnTypes.NumField1, typConnection) = YesNoType.Yes Then
                 MessageBox.Show(typDebtor.Notes, "Debtor Notes", MessageBoxButtons.OK)
                 ShowDebtorNotes = True
             End If
@@ -610,9 +610,9 @@ Partial Public Class clsConsignment
             Dim strSQL As String = ""
             Dim dsConsignmentExceptions As DataSet
 
-            Dim lngDupConRefExceptionTypeID As Long = Val(clsParamVar.GetValue(typConnection, "CONSIGNMENT_IMPORT_EXCEPTION_TYPE", ReturnTypes.Param_Short, "DUPLICATE_REFERNCE_EXCEPTION", ReturnTypes.Long_Total, False, False))
-            Dim lngDupCustRefExceptionTypeID As Long = Val(clsParamVar.GetValue(typConnection, "CONSIGNMENT_IMPORT_EXCEPTION_TYPE", ReturnTypes.Param_Short, "DUPLICATE_CUSTOMER_REFERENCE_EXCEPTION", ReturnTypes.Long_Total, False, False))
-            Dim lngBlankConRefExceptionTypeID As Long = Val(clsParamVar.GetValue(typConnection, "CONSIGNMENT_IMPORT_EXCEPTION_TYPE", ReturnTypes.Param_Short, "BLANK_CONSIGNMENT_REFERENCE", ReturnTypes.Long_Total, False, False))
+            Dim lngDupConRefExceptionTypeID As Long = Val(clsParamVar.GetValue(typConnection, "CONSIGNMENT_IMPORT_EXCEPTION_TYPE", ReturnTypes.Code, "DUPLICATE_REFERNCE_EXCEPTION", ReturnTypes.NumField1, False, False))
+            Dim lngDupCustRefExceptionTypeID As Long = Val(clsParamVar.GetValue(typConnection, "CONSIGNMENT_IMPORT_EXCEPTION_TYPE", ReturnTypes.Code, "DUPLICATE_CUSTOMER_REFERENCE_EXCEPTION", ReturnTypes.NumField1, False, False))
+            Dim lngBlankConRefExceptionTypeID As Long = Val(clsParamVar.GetValue(typConnection, "CONSIGNMENT_IMPORT_EXCEPTION_TYPE", ReturnTypes.Code, "BLANK_CONSIGNMENT_REFERENCE", ReturnTypes.NumField1, False, False))
             ' Cleared after the parameter reads and before the query, so the emptiness check below
             ' reflects only the query.
             typConnection.dbcConnector.ClearErrorException()

@@ -47,30 +47,30 @@ Partial Public Class clsConsignment : Implements iGetDetails
             ' If a collection line is already collected by an agent or directed to a depot, the
             ' consignment's manifest lines become delivery lines directed to a depot. Otherwise
             ' the delivery depot's planning row is removed.
-            sNewConsignmentLineSQL = "IF EXISTS(SELECT ID FROM TMS_ManifestLine WHERE ConsignmentID = " & typConsignment.ID & " AND ManifestType = " & ManifestType.Collection
+            sNewConsignmentLineSQL = "IF EXISTS(SELECT ID FROM TMS_ManifestLine WHERE ConsignmentID = " & typConsignment.ID & " AND ManifestType = " & e_ManifestType.Collection
             sNewConsignmentLineSQL &= " AND LineStatusID IN("
-            sNewConsignmentLineSQL &= clsParamVar.GetID(typConnection, "TRACKING_STATUS", CInt(TrackingStatusTypes.CollectedByAgent), ReturnTypes.ID, False)
-            sNewConsignmentLineSQL &= ", " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", CInt(TrackingStatusTypes.DirectedToDepot), ReturnTypes.ID, False)
+            sNewConsignmentLineSQL &= clsParamVar.GetID(typConnection, "TRACKING_STATUS", CInt(e_TrackingStatus.CollectedByAgent), ReturnTypes.ID, False)
+            sNewConsignmentLineSQL &= ", " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", CInt(e_TrackingStatus.DirectedToDepot), ReturnTypes.ID, False)
             sNewConsignmentLineSQL &= "))" & vbCrLf
             sNewConsignmentLineSQL &= " BEGIN " & vbCrLf
-            sNewConsignmentLineSQL &= "    UPDATE TMS_ManifestLine SET ManifestType = " & ManifestType.Delivery
-            sNewConsignmentLineSQL &= " , LineStatusID = " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", CInt(TrackingStatusTypes.DirectedToDepot), ReturnTypes.ID, False)
+            sNewConsignmentLineSQL &= "    UPDATE TMS_ManifestLine SET ManifestType = " & e_ManifestType.Delivery
+            sNewConsignmentLineSQL &= " , LineStatusID = " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", CInt(e_TrackingStatus.DirectedToDepot), ReturnTypes.ID, False)
             sNewConsignmentLineSQL &= " WHERE ConsignmentID = " & typConsignment.ID
             sNewConsignmentLineSQL &= " END " & vbCrLf
             sNewConsignmentLineSQL &= " ELSE " & vbCrLf & " BEGIN "
-            sNewConsignmentLineSQL &= "    DELETE FROM TMS_ConsignmentPlanning WHERE ConsignmentID = " & typConsignment.ID & " AND LocationReferenceTypeID =  " & clsParamVar.GetID(typConnection, "TRACKING_LOCATION", CInt(TrackingLocationTypes.Depot), ReturnTypes.ID, False)
+            sNewConsignmentLineSQL &= "    DELETE FROM TMS_ConsignmentPlanning WHERE ConsignmentID = " & typConsignment.ID & " AND LocationReferenceTypeID =  " & clsParamVar.GetID(typConnection, "TRACKING_LOCATION", CInt(e_TrackingLocation.Depot), ReturnTypes.ID, False)
             sNewConsignmentLineSQL &= "    AND LocationReferenceID = " & typConsignment.DeliveryDepotID
             sNewConsignmentLineSQL &= " END " & vbCrLf
           End If
         Else
           'Changed from One Row To Two
-          sNewConsignmentLineSQL = "IF EXISTS(SELECT ID FROM TMS_ManifestLine WHERE ConsignmentID = " & typConsignment.ID & " AND ManifestType = " & ManifestType.Delivery
+          sNewConsignmentLineSQL = "IF EXISTS(SELECT ID FROM TMS_ManifestLine WHERE ConsignmentID = " & typConsignment.ID & " AND ManifestType = " & e_ManifestType.Delivery
           sNewConsignmentLineSQL &= " AND LineStatusID "
           sNewConsignmentLineSQL &= " IN("
-          sNewConsignmentLineSQL &= clsParamVar.GetID(typConnection, "TRACKING_STATUS", CInt(TrackingStatusTypes.DirectedToDepot), ReturnTypes.ID, False)
+          sNewConsignmentLineSQL &= clsParamVar.GetID(typConnection, "TRACKING_STATUS", CInt(e_TrackingStatus.DirectedToDepot), ReturnTypes.ID, False)
           sNewConsignmentLineSQL &= "))" & vbCrLf
           sNewConsignmentLineSQL &= " BEGIN " & vbCrLf
-          sNewConsignmentLineSQL &= "    UPDATE TMS_ManifestLine SET ManifestType = " & ManifestType.Collection
+          sNewConsignmentLineSQL &= "    UPDATE TMS_ManifestLine SET ManifestType = " & e_ManifestType.Collection
           sNewConsignmentLineSQL &= " , LineStatusID = " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", 7, ReturnTypes.ID, False)
           sNewConsignmentLineSQL &= " WHERE ConsignmentID = " & typConsignment.ID
           sNewConsignmentLineSQL &= " END " & vbCrLf

@@ -54,11 +54,11 @@ Partial Public Class clsConsignment
             Dim sSQLQuery As String = ""
 
             Dim bAssignCommonNumber As Boolean = (clsClientPreferences.GetClientPrefDefaultID(sPreferenceName:="CONS_USE_COMMON_NUMBER",
-                                                                                           typConnectionVars:=typConnection) = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.DISPLAY_TEXT))
+                                                                                           typConnectionVars:=typConnection) = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.ID))
 
 
             Dim bUseSubcontractorNumbers As Boolean = (clsClientPreferences.GetClientPrefDefaultID(sPreferenceName:="CONS_USE_SUBCONTRACTOR_NUMBER",
-                                                                                                   typConnectionVars:=typConnection) = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.DISPLAY_TEXT))
+                                                                                                   typConnectionVars:=typConnection) = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.ID))
 
 
             Dim bAllowPreDeliveries As Boolean = (clsClientPreferences.GetClientPrefDefaultID(sPreferenceName:="USE_CONSIGN_PRE_DELIV", typConnectionVars:=typConnection) = clsYesNoVar.Yes(typConnectionVars:=typConnection))
@@ -344,7 +344,7 @@ Partial Public Class clsConsignment
                 ' When this method owns the transaction, everything from here on runs after
                 ' the commit and outside it. A split, consolidation or barcode link that fails
                 ' afterwards cannot undo the saved consignment.
-                Dim bValidFreightType As Boolean = clsParamVar.GetFlag(typConnection, "FREIGHT_TYPE", ReturnTypes.DISPLAY_TEXT, .FreightTypeID, ReturnTypes.FLAG_A)
+                Dim bValidFreightType As Boolean = clsParamVar.GetFlag(typConnection, "FREIGHT_TYPE", ReturnTypes.ID, .FreightTypeID, ReturnTypes.FlagField1)
 
                 ' A split needs four things: NotSplitFlag is No, the freight type has flag A
                 ' or FULL_ITEM_TRACKING is Yes, and the status is neither BOOKED nor

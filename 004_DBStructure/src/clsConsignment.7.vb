@@ -368,7 +368,7 @@ Partial Public Class clsConsignment
             ' A ChargeTypeID of 0 or less means no charge type, and the pricing code stays 0.
             If typConsignment.ChargeTypeID <= 0 Then Exit Sub
 
-            sFeatures = clsParamVar.GetValue(typConnection, "CHARGE_TYPE_FEATURES", ReturnTypes.eParamVar_ID, typConsignment.ChargeTypeID, ReturnTypes.eparamvar_Number, False, False).ToString()
+            sFeatures = clsParamVar.GetValue(typConnection, "CHARGE_TYPE_FEATURES", ReturnTypes.ID, typConsignment.ChargeTypeID, ReturnTypes.NumField1, False, False).ToString()
             ' Val reads the leading number and CLng rounds it: "12" gives 12, "12.7" gives 13, and
             ' "abc" or "" gives 0.
             typConsignment._ChargeTypePricingCodeID = CLng(Val(sFeatures))

@@ -78,7 +78,7 @@ Public Class clsConsignmentBarcode
                     Dim sConsignmentNumber As String = typConsignment.Consignment_Number.ToString.PadLeft(7, "0")
                     Dim sItemNumber As String = typCNItemLine.ItemNo.ToString.PadLeft(2, "0")
                     Dim sServiceCode As String = clsParamVar.GetValue(typConnection, "SUBCONTRACTOR_SERVICE_CODE", LANTAVIA.Enums.ReturnTypes.ID, typConsignment._SubContractor.ServiceCodeID, LANTAVIA.Enums.ReturnTypes.Code, False, False).PadLeft(5, "0")
-                    Dim sOptionCode As String = clsParamVar.GetValue(typConnection, "SUBCONTRACTOR_SERVICE_CODE", LANTAVIA.Enums.ReturnTypes.ID, typConsignment._SubContractor.ServiceCodeID, LANTAVIA.Enums.ReturnTypes.HeaderOutput, False, False).PadLeft(2, "0")
+                    Dim sOptionCode As String = clsParamVar.GetValue(typConnection, "SUBCONTRACTOR_SERVICE_CODE", LANTAVIA.Enums.ReturnTypes.ID, typConsignment._SubContractor.ServiceCodeID, LANTAVIA.Enums.ReturnTypes.ID, False, False).PadLeft(2, "0")
                     Dim sExtra1 As String = "0"
 
                     ' OCR Format Verifier
@@ -142,7 +142,7 @@ Public Class clsConsignmentBarcode
 
                     Dim sTrackId As String = "T"
                     Dim sPostCode As String = typConsignment.ReceiverAddress.Postcode.PadLeft(4, "0")
-                    Dim sServiceCode As String = clsParamVar.GetValue(typConnection, "SUBCONTRACTOR_SERVICE_CODE", LANTAVIA.Enums.ReturnTypes.ID, typConsignment._SubContractor.ServiceCodeID, LANTAVIA.Enums.ReturnTypes.HeaderOutput, False, False).PadLeft(2, "0")
+                    Dim sServiceCode As String = clsParamVar.GetValue(typConnection, "SUBCONTRACTOR_SERVICE_CODE", LANTAVIA.Enums.ReturnTypes.ID, typConsignment._SubContractor.ServiceCodeID, LANTAVIA.Enums.ReturnTypes.ID, False, False).PadLeft(2, "0")
                     Dim sCustomerId As String = typConsignment._SubContractor._CustomerIdentifier.PadRight(4, "0")
 
 

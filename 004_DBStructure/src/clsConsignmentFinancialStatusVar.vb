@@ -43,39 +43,39 @@ Public Class clsConsignmentFinancialStatusVar
                 ' an empty string.
                 If .Count = 1 Then
                     Select Case eReturnField
-                        Case LANTAVIA.Enums.ReturnTypes.description
+                        Case LANTAVIA.Enums.ReturnTypes.Description
                             returnString = .Item(0).Item("Description").ToString
                         Case LANTAVIA.Enums.ReturnTypes.ID
                             returnString = .Item(0).Item("ID").ToString
-                        Case LANTAVIA.Enums.ReturnTypes.numfield1
+                        Case LANTAVIA.Enums.ReturnTypes.NumField1
                             returnString = .Item(0).Item("NumField1").ToString
-                        Case LANTAVIA.Enums.ReturnTypes.numfield2
+                        Case LANTAVIA.Enums.ReturnTypes.NumField2
                             returnString = .Item(0).Item("NumField2").ToString
-                        Case LANTAVIA.Enums.ReturnTypes.numfield3
+                        Case LANTAVIA.Enums.ReturnTypes.NumField3
                             returnString = .Item(0).Item("NumField3").ToString
-                        Case LANTAVIA.Enums.ReturnTypes.numfield4
+                        Case LANTAVIA.Enums.ReturnTypes.NumField4
                             returnString = .Item(0).Item("NumField4").ToString
-                        Case LANTAVIA.Enums.ReturnTypes.numfield5
+                        Case LANTAVIA.Enums.ReturnTypes.NumField5
                             returnString = .Item(0).Item("NumField5").ToString
-                        Case LANTAVIA.Enums.ReturnTypes.flagfield1
+                        Case LANTAVIA.Enums.ReturnTypes.FlagField1
                             returnString = .Item(0).Item("FlagField1").ToString
-                        Case LANTAVIA.Enums.ReturnTypes.flagfield2
+                        Case LANTAVIA.Enums.ReturnTypes.FlagField2
                             returnString = .Item(0).Item("FlagField2").ToString
-                        Case LANTAVIA.Enums.ReturnTypes.flagfield3
+                        Case LANTAVIA.Enums.ReturnTypes.FlagField3
                             returnString = .Item(0).Item("FlagField3").ToString
-                        Case LANTAVIA.Enums.ReturnTypes.flagfield4
+                        Case LANTAVIA.Enums.ReturnTypes.FlagField4
                             returnString = .Item(0).Item("FlagField4").ToString
-                        Case LANTAVIA.Enums.ReturnTypes.flagfield5
+                        Case LANTAVIA.Enums.ReturnTypes.FlagField5
                             returnString = .Item(0).Item("FlagField5").ToString
-                        Case LANTAVIA.Enums.ReturnTypes.textfield1
+                        Case LANTAVIA.Enums.ReturnTypes.TextField1
                             returnString = .Item(0).Item("TextField1").ToString
-                        Case LANTAVIA.Enums.ReturnTypes.textfield2
+                        Case LANTAVIA.Enums.ReturnTypes.TextField2
                             returnString = .Item(0).Item("TextField2").ToString
-                        Case LANTAVIA.Enums.ReturnTypes.textfield3
+                        Case LANTAVIA.Enums.ReturnTypes.TextField3
                             returnString = .Item(0).Item("TextField3").ToString
-                        Case LANTAVIA.Enums.ReturnTypes.textfield4
+                        Case LANTAVIA.Enums.ReturnTypes.TextField4
                             returnString = .Item(0).Item("TextField4").ToString
-                        Case LANTAVIA.Enums.ReturnTypes.textfield5
+                        Case LANTAVIA.Enums.ReturnTypes.TextField5
                             returnString = .Item(0).Item("TextField5").ToString
                     End Select
                 End If

@@ -188,4 +188,18 @@ FuntionExit:
 
     End Sub
 
+
+    ''' <summary>
+    ''' The cubic conversion of one line, from the general freight module of the given pricing
+    ''' code.
+    ''' </summary>
+    Public Overridable Function GetCubicConversionUnit(ByRef typConsignment As cls_TMS_Consignment, ByVal lLineNumber As Long, ByVal typMainPricingCode As clsNewPricingCodeVariables) As Decimal Implements IConsignmentPricingInterface.GetCubicConversionUnit
+        Try
+            Dim typGeneralFreight As New clsTransportPricing_GeneralFreight(typMainPricingCode.prmPricingCode.ID, Me._typConnection)
+            Return typGeneralFreight.GetCubicConversionUnit(typConsignment, lLineNumber, typMainPricingCode)
+        Catch ex As Exception
+            _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return 0
+    End Function
 End Class

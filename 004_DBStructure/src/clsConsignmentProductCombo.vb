@@ -118,10 +118,10 @@ Public Class clsConsignmentProductCombo
             'bUseCommodityParam is so we can idenity between commodity and product
             If bUseCommodityParam Then
                 ' get the commodity type to see if the rules follow a type
-                Dim bShowDangerousGoods As Boolean = clsParamVar.GetFlag(typConnection, "FREIGHT_TYPE", ReturnTypes.CustomCode, lFreightTypeID, ReturnTypes.FlagField4, False)
+                Dim bShowDangerousGoods As Boolean = clsParamVar.GetFlag(typConnection, "FREIGHT_TYPE", ReturnTypes.ID, lFreightTypeID, ReturnTypes.FlagField4, False)
                 ' A commodity's FlagField4 and FlagField5 must equal these two freight-type flags
                 ' exactly. With both flags False, only commodities with both flags off are listed.
-                Dim bShowControlledGoods As Boolean = clsParamVar.GetFlag(typConnection, "FREIGHT_TYPE", ReturnTypes.CustomCode, lFreightTypeID, ReturnTypes.FlagField5, False)
+                Dim bShowControlledGoods As Boolean = clsParamVar.GetFlag(typConnection, "FREIGHT_TYPE", ReturnTypes.ID, lFreightTypeID, ReturnTypes.FlagField5, False)
 
                 sSQL = " SELECT  "
                 sSQL &= " P.ID "

@@ -124,7 +124,7 @@ Public Class clsConsignmentStatusVar
                 ' NumField1 make that status unresolvable.
                 If .Count = 1 Then
                     Select Case eReturnField
-                        Case ReturnTypes.Desc : GetValue = .Item(0)("Description").ToString
+                        Case ReturnTypes.Description : GetValue = .Item(0)("Description").ToString
                         Case ReturnTypes.ID : GetValue = .Item(0)("ID").ToString
                         Case ReturnTypes.NumField1 : GetValue = .Item(0)("NumField1").ToString
                         Case ReturnTypes.NumField2 : GetValue = .Item(0)("NumField2").ToString

@@ -115,7 +115,7 @@ Public Class clsConsignmentTemplate
                 dblTotalPallets = Math.Ceiling(dblTotalPallets)
 
                 ' Populate containers for FCL (Full Container Load) type ConsignmentTemplates, so a container line is inserted for each consignment created
-                If clsParamVar.GetFlag(typConnection, "FREIGHT_TYPE", ReturnTypes.ID, typConsignmentTemplate.FreightTypeID, ReturnTypes.FCL_CONSIGNMENT, False) = True Then
+                If clsParamVar.GetFlag(typConnection, "FREIGHT_TYPE", ReturnTypes.ID, typConsignmentTemplate.FreightTypeID, ReturnTypes.FlagField1, False) = True Then
                     ' One line is added per rounded pallet. For example, 4 pallets gives i = 0 to
                     ' 3, which is 4 new lines, while a total of 0 gives 0 to -1, which adds none.
                     ' The FCL and FFL flags are tested separately, so a freight type flagged as
@@ -128,7 +128,7 @@ Public Class clsConsignmentTemplate
                 End If
 
                 ' Populate fleet lines for FFL (Full Fleet Load) type ConsignmentTemplates, so a fleet line is inserted for each consignment created
-                If clsParamVar.GetFlag(typConnection, "FREIGHT_TYPE", ReturnTypes.ID, typConsignmentTemplate.FreightTypeID, ReturnTypes.FFL_CONSIGNMENT, False) = True Then
+                If clsParamVar.GetFlag(typConnection, "FREIGHT_TYPE", ReturnTypes.ID, typConsignmentTemplate.FreightTypeID, ReturnTypes.FlagField1, False) = True Then
                     For i As Integer = 0 To CInt(dblTotalPallets - 1)
                         Dim typFleetLine As New cls_TMS_ConsignmentFleet
                         ' Set the fleet line just add them in a default as vehicles could have difference configs

@@ -14,7 +14,7 @@ Public Class clsCopyCustomerPricing : Implements IDisposable
     Public Sub New(typConnection As IConnectionVars)
         Try
             _typConnection = typConnection
-            _typCopyClass = New clsCopyPricingGeneric(enumPricingTableType.CustomerPricing, typConnection)
+            _typCopyClass = New clsCopyPricingGeneric(enumPricingTableType.Debtor, typConnection)
 
         Catch exError As Exception
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, exError, MsgBoxStyle.Critical)

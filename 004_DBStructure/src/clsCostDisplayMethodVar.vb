@@ -17,7 +17,7 @@ Public Class clsCostDisplayMethodVar
         End Try
     End Sub
 
-    Public Shared Function GetValue(ByVal eType As EnumCostDiplayMethod, ByVal typConnection As IConnectionVars, Optional ByVal eField As ReturnTypes = ReturnTypes.Name) As String
+    Public Shared Function GetValue(ByVal eType As EnumCostDiplayMethod, ByVal typConnection As IConnectionVars, Optional ByVal eField As ReturnTypes = ReturnTypes.Description) As String
         Dim strResult As String = ""
         Try
             If _dtvView Is Nothing Then LoadData(typConnection)
@@ -26,8 +26,8 @@ Public Class clsCostDisplayMethodVar
             ' the last filter stays on it.
             _dtvView.RowFilter = "NumField1 = " & Val(eType)
             If _dtvView.Count > 0 Then
-                ' The enum member name is the column name, e.g. ReturnTypes.Name reads column
-                ' "Name".
+                ' The enum member name is the column name, e.g. ReturnTypes.Description reads column
+                ' "Description".
                 strResult = _dtvView(0).Item(eField.ToString())
             End If
         Catch exc As Exception

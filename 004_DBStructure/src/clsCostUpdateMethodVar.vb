@@ -21,7 +21,7 @@ Public Class clsCostUpdateMethodVar
 		End Try
 
 	End Sub
-	Public Shared Function GetValue(ByVal eStatus As eCostUpdateMethod, ByVal typConnection As IConnectionVars, Optional ByVal eField As ReturnTypes = ReturnTypes.ValueName) As String
+	Public Shared Function GetValue(ByVal eStatus As eCostUpdateMethod, ByVal typConnection As IConnectionVars, Optional ByVal eField As ReturnTypes = ReturnTypes.Description) As String
 		GetValue = ""
 		Try
 			If _dtvView Is Nothing Then

@@ -386,7 +386,7 @@ Public Class clsCreateNotification
                             typConnection.chlHandler.LogError(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.chlHandler.GetMLMessage("clsCreateNotification_1",
                                                                        clsParamVar.GetValue(typConnection,
                                                                                             "EXPORT_MAILING_TYPE",
-                                                                                            resultType:=ReturnTypes.ShortDesc,
+                                                                                            resultType:=ReturnTypes.NumField1,
                                                                                             value:=eEmailAndExportType)))
                             Return False
                         End If

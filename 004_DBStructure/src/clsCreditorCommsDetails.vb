@@ -1,5 +1,6 @@
 Imports LANTAVIA.Interfaces
 Imports LANTAVIA.Entities
+Imports LANTAVIA.Enums
 ''' <summary>
 ''' Loads, saves and edits a creditor's communication preferences. The shared members build SQL and
 ''' map rows to cls_CreditorCommsDetails. The instance members drive one grid, where each type

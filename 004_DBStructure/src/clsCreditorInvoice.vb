@@ -215,7 +215,7 @@ Public Class clsCreditorInvoice
 
             'if invoice is being set as updated - update due date on transaction
             If typFMS_CreditorInvoice.InvoiceUpdated = YesNoType.True And bSuccess Then
-                If _lDocTypeID = 0 Then _lDocTypeID = typConnection.prmParameters.GetParamID("DOCUMENT_REF_TYPE", SearchParam_Types.SearchCriteria, e_Document_ReferenceType.Creditor)
+                If _lDocTypeID = 0 Then _lDocTypeID = typConnection.prmParameters.GetParamID("DOCUMENT_REF_TYPE", SearchParam_Types.SearchCriteria, eDocumentReferenceType.Creditor)
                 sSql = "UPDATE FMS_CreditorTransaction "
                 sSql &= " SET DueDate = " & typConnection.dbcConnector.Date2SQL(typFMS_CreditorInvoice.DueDate)
                 sSql &= " WHERE DocumentReferenceID = " & typFMS_CreditorInvoice.ID
@@ -1480,7 +1480,7 @@ Public Class clsCreditorInvoice
             For Each lInvoiceID In lstInvoiceID
                 Dim sUserName As String = ""
 
-                Dim typRecordLock As cls_RecordLock = clsRecordLock.Populate(typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", SearchParam_Types.SearchCriteria, e_Record_Lock_Type.FMS_CreditorInvoice), lInvoiceID, typConnection)
+                Dim typRecordLock As cls_RecordLock = clsRecordLock.Populate(typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", SearchParam_Types.SearchCriteria, eRecordLockType.CreditorInvoice), lInvoiceID, typConnection)
 
                 ' Any result other than False, including an error, counts as locked.
                 If clsRecordLock.CheckLock(typRecordLock, False, typConnection, sUserName) <> TrueFalseErrorType.False Then

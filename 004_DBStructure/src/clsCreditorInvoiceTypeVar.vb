@@ -58,41 +58,41 @@ Public Class clsCreditorInvoiceTypeVar
 
 					Select Case eReturnField
 
-						Case ReturnTypes.dtDescription
+						Case ReturnTypes.Description
 							' A DBNull field also becomes an empty string, so it cannot be told
 							' apart from a missing row.
 							sReturnedValue = .Item(0)("Description").ToString
-						Case ReturnTypes.dtID
+						Case ReturnTypes.ID
 							sReturnedValue = .Item(0)("ID").ToString
-						Case ReturnTypes.dtNumField1
+						Case ReturnTypes.NumField1
 							sReturnedValue = .Item(0)("NumField1").ToString
-						Case ReturnTypes.dtNumField2
+						Case ReturnTypes.NumField2
 							sReturnedValue = .Item(0)("NumField2").ToString
-						Case ReturnTypes.dtNumField3
+						Case ReturnTypes.NumField3
 							sReturnedValue = .Item(0)("NumField3").ToString
-						Case ReturnTypes.dtNumField4
+						Case ReturnTypes.NumField4
 							sReturnedValue = .Item(0)("NumField4").ToString
-						Case ReturnTypes.dtNumField5
+						Case ReturnTypes.NumField5
 							sReturnedValue = .Item(0)("NumField5").ToString
-						Case ReturnTypes.dtFlagField1
+						Case ReturnTypes.FlagField1
 							sReturnedValue = .Item(0)("FlagField1").ToString
-						Case ReturnTypes.dtFlagField2
+						Case ReturnTypes.FlagField2
 							sReturnedValue = .Item(0)("FlagField2").ToString
-						Case ReturnTypes.dtFlagField3
+						Case ReturnTypes.FlagField3
 							sReturnedValue = .Item(0)("FlagField3").ToString
-						Case ReturnTypes.dtFlagField4
+						Case ReturnTypes.FlagField4
 							sReturnedValue = .Item(0)("FlagField4").ToString
-						Case ReturnTypes.dtFlagField5
+						Case ReturnTypes.FlagField5
 							sReturnedValue = .Item(0)("FlagField5").ToString
-						Case ReturnTypes.dtTextField1
+						Case ReturnTypes.TextField1
 							sReturnedValue = .Item(0)("TextField1").ToString
-						Case ReturnTypes.dtTextField2
+						Case ReturnTypes.TextField2
 							sReturnedValue = .Item(0)("TextField2").ToString
-						Case ReturnTypes.dtTextField3
+						Case ReturnTypes.TextField3
 							sReturnedValue = .Item(0)("TextField3").ToString
-						Case ReturnTypes.dtTextField4
+						Case ReturnTypes.TextField4
 							sReturnedValue = .Item(0)("TextField4").ToString
-						Case ReturnTypes.dtTextField5
+						Case ReturnTypes.TextField5
 							sReturnedValue = .Item(0)("TextField5").ToString
 
 					End Select

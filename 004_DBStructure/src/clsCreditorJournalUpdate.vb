@@ -36,11 +36,11 @@ Public Class clsCreditorJournalUpdate
     Public Sub New(ByVal typConnection As IConnectionVars)
         Try
             If _lJournalTxnTypeID = 0 Then
-                _lJournalTxnTypeID = typConnection.prmParameters.GetParamID("CREDITOR_TXN_RECORD_TYPE", SearchParam_Types.Integer_Type, eCreditorTxnType.Journal, SearchParam_SortByTypes.ParameterValueID_ASC)
-                _lReverseJournalTxnTypeID = typConnection.prmParameters.GetParamID("CREDITOR_TXN_RECORD_TYPE", SearchParam_Types.Integer_Type, eCreditorTxnType.JournalReverse, SearchParam_SortByTypes.ParameterValueID_ASC)
-                _lDocTypeID = typConnection.prmParameters.GetParamID("DOCUMENT_REF_TYPE", SearchParam_Types.Integer_Type, eDocRefType.Journal, SearchParam_SortByTypes.ParameterValueID_ASC)
+                _lJournalTxnTypeID = typConnection.prmParameters.GetParamID("CREDITOR_TXN_RECORD_TYPE", SearchParam_Types.Integer_Type, eCreditorTransactionRecordType.Journal, SearchParam_SortByTypes.ParameterValueID_ASC)
+                _lReverseJournalTxnTypeID = typConnection.prmParameters.GetParamID("CREDITOR_TXN_RECORD_TYPE", SearchParam_Types.Integer_Type, eCreditorTransactionRecordType.ReverseCreditorJournal, SearchParam_SortByTypes.ParameterValueID_ASC)
+                _lDocTypeID = typConnection.prmParameters.GetParamID("DOCUMENT_REF_TYPE", SearchParam_Types.Integer_Type, eDocumentReferenceType.Journal, SearchParam_SortByTypes.ParameterValueID_ASC)
                 _lLockTypeID = typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", SearchParam_Types.Integer_Type, eRecordLockType.FMS_CreditorJournal, SearchParam_SortByTypes.ParameterValueID_ASC)
-                _lInvoiceDocTypeID = typConnection.prmParameters.GetParamID("DOCUMENT_REF_TYPE", SearchParam_Types.Integer_Type, eDocRefType.CreditorInvoice, SearchParam_SortByTypes.ParameterValueID_ASC)
+                _lInvoiceDocTypeID = typConnection.prmParameters.GetParamID("DOCUMENT_REF_TYPE", SearchParam_Types.Integer_Type, eDocumentReferenceType.CreditorInvoice, SearchParam_SortByTypes.ParameterValueID_ASC)
             End If
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)

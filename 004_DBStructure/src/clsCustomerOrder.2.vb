@@ -278,9 +278,9 @@ Partial Public Class clsCustomerOrder
     Dim sSQL As String = ""
 
         Try
-            sSQL = "UPDATE CustomerOrder SET FinancialStatusID = " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_FINANCIAL_STATUS", eStatus, ReturnTypes.eLong, False)
+            sSQL = "UPDATE CustomerOrder SET FinancialStatusID = " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_FINANCIAL_STATUS", eStatus, ReturnTypes.NumField1, False)
             sSQL &= " WHERE ID = " & lCustomerOrderID
-            sSQL &= " AND FinancialStatusID = " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_FINANCIAL_STATUS", eExistStatus, ReturnTypes.eLong, False)
+            sSQL &= " AND FinancialStatusID = " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_FINANCIAL_STATUS", eExistStatus, ReturnTypes.NumField1, False)
 
         Catch ex As Exception
             sSQL = "EXEC LogCriticalError '" & System.Reflection.MethodBase.GetCurrentMethod.Name & "'"
@@ -371,7 +371,7 @@ Partial Public Class clsCustomerOrder
     Public Shared Function PrintBulkDespatchDocket_PostProcess(ByVal lBulkPickID As Long, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars) As Boolean
         Try
             Dim sSQL As String = ""
-            Dim lStatusID = clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.eDespatched, ReturnTypes.eLong, False)
+            Dim lStatusID = clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.eDespatched, ReturnTypes.NumField1, False)
             ' An ID below 1 means the status lookup did not resolve, so the slip is left untouched
             ' and False is returned.
             If lStatusID < 1 Then

@@ -367,12 +367,12 @@ Partial Public Class clsCustomerOrder
             End If
 
             'if in accounts then should not be changed
-            If typCustomerOrder.FinancialStatusID = clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_FINANCIAL_STATUS", enum_CusOrdFinancialStatus.In_Accounts, CType(4, ReturnTypes), False) Then
+            If typCustomerOrder.FinancialStatusID = clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_FINANCIAL_STATUS", eCustOrdFinancialStatus.In_Accounts, CType(4, ReturnTypes), False) Then
                 typConnection.chlHandler.MLMsg_Handler("ReverseCustomerOrder_4", MsgBoxStyle.Exclamation, typCustomerOrder.OrderNo & "-" & typCustomerOrder.BackOrderNo)
                 Return False
             End If
             'if Posted then should not be changed
-            If typCustomerOrder.FinancialStatusID = clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_FINANCIAL_STATUS", enum_CusOrdFinancialStatus.Posted, CType(4, ReturnTypes), False) Then
+            If typCustomerOrder.FinancialStatusID = clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_FINANCIAL_STATUS", eCustOrdFinancialStatus.Posted, CType(4, ReturnTypes), False) Then
                 typConnection.chlHandler.MLMsg_Handler("ReverseCustomerOrder_10", MsgBoxStyle.Exclamation, typCustomerOrder.OrderNo & "-" & typCustomerOrder.BackOrderNo)
                 Return False
             End If
@@ -423,7 +423,7 @@ Partial Public Class clsCustomerOrder
                             strSQL = strSQL & " INNER JOIN TMS_Manifest ON TMS_Manifest.ID = TMS_ManifestLine.ManifestID "
                             strSQL = strSQL & " WHERE ConsignmentID = " & typConsignment.ID
                             strSQL = strSQL & " AND TMS_Manifest.StatusID <> " & clsParamVar.GetID(typConnection, "MANIFEST_STATUS", 0, CType(4, ReturnTypes), False)
-                            strSQL = strSQL & " AND TMS_ManifestLine.LineStatusID <> " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", EnumTMSTrackingStatus.DNL, CType(4, ReturnTypes), False)
+                            strSQL = strSQL & " AND TMS_ManifestLine.LineStatusID <> " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.DNL, CType(4, ReturnTypes), False)
 
                             dtsMain = typConnection.dbcConnector.GetDataSet(strSQL)
                             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsMain)
@@ -466,7 +466,7 @@ Partial Public Class clsCustomerOrder
                     End If
                     Select Case clsParamVar.GetEnum(typConnection, "STOCK_ORDER_STATUS", typStockOrder.StatusID, CType(4, ReturnTypes), False)
                         ' These two statuses pass; every other status is refused.
-                        Case EnumStockOrderStatus.AUTO_CREATED, EnumStockOrderStatus.PENDING
+                        Case eStockOrderStatus.AUTO_CREATED, eStockOrderStatus.PENDING
                         Case Else
                             typConnection.chlHandler.MLMsg_Handler("frmCustomerOrder_89", MsgBoxStyle.Exclamation, typCustomerOrder.OrderNo & "-" & typCustomerOrder.BackOrderNo)
                             Return False

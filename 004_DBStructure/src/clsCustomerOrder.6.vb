@@ -272,10 +272,10 @@ Partial Public Class clsCustomerOrder
 
       'Validate Bulkslip can be assigned to
       Select Case clsParamVar.GetEnum(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", typBulkSlip.StatusID)
-        Case ENUM_CUSTOMER_ORDER_PHYSICAL_STATUS.Completed
+        Case eCustOrdPhysicalStatus.Completed
           typConnection.chlHandler.MLMsg_Handler("clsCustomerOrder_8", MsgBoxStyle.Exclamation, {typBulkSlip.SlipNumber})
           Return False
-        Case ENUM_CUSTOMER_ORDER_PHYSICAL_STATUS.Cancelled
+        Case eCustOrdPhysicalStatus.Cancelled
           typConnection.chlHandler.MLMsg_Handler("clsCustomerOrder_7", MsgBoxStyle.Exclamation, {typBulkSlip.SlipNumber})
           Return False
       End Select
@@ -509,7 +509,7 @@ Partial Public Class clsCustomerOrder
       ' The lookup happens only on the first call. Later calls reuse the cached ID for every
       ' connection.
       If _lLockTypeID = 0 Then
-        _lLockTypeID = typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", , CStr(LANTAVIA.Enums.EnumRecordLock_Type.CustomerOrder))
+        _lLockTypeID = typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", , CStr(eRecordLockType.CustomerOrder))
       End If
 
       clsRecordLock.UnLockRecord(_lLockTypeID, lCustomerOrderID, typConnection)

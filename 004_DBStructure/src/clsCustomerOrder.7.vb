@@ -5,7 +5,6 @@ Imports LANTAVIA.Enums
 Imports LANTAVIA.Entities
 Imports LANTAVIA.Interfaces
 Imports LANTAVIA.Interfaces.Business
-Imports AdvancedTextBox.iGetDetails
 Imports System.Text.RegularExpressions
 
 Partial Public Class clsCustomerOrder
@@ -38,7 +37,7 @@ Partial Public Class clsCustomerOrder
             For Each lCustomerOrderID In lstCustomerOrderIDs
                 lCustomerOrderStatus = GetCustomerOrderStatus(lCustomerOrderID, typConnection2)
                 ' Statuses other than those listed are left alone and the order stays in the list.
-                Select Case clsParamVar.GetEnum(typConnection2, "CUSTOMER_ORDER_PHYSICAL_STATUS", lCustomerOrderStatus, ReturnTypes.Num, False)
+                Select Case clsParamVar.GetEnum(typConnection2, "CUSTOMER_ORDER_PHYSICAL_STATUS", lCustomerOrderStatus, ReturnTypes.NumField1, False)
                     Case clsCustomerOrderEnums.ENUM_CUSTOMER_ORDER_PHYSICAL_STATUS.PARTIALLY_PICKED, clsCustomerOrderEnums.ENUM_CUSTOMER_ORDER_PHYSICAL_STATUS.PARTIALLY_PICKED_IN_QUEUE
                         ' A False result, including after a handled exception, sends the order to
                         ' the bulk pick slip list.
@@ -142,7 +141,7 @@ Partial Public Class clsCustomerOrder
             If AutoDespatch AndAlso dTotalQty = 0 Then
                 ' The order is saved as READY_TO_DESPATCH, and the result of the save becomes the
                 ' return value.
-                typOrder.OperationalStatusID = clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", clsCustomerOrderEnums.ENUM_CUSTOMER_ORDER_PHYSICAL_STATUS.READY_TO_DESPATCH, ReturnTypes.Num, False)
+                typOrder.OperationalStatusID = clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", clsCustomerOrderEnums.ENUM_CUSTOMER_ORDER_PHYSICAL_STATUS.READY_TO_DESPATCH, ReturnTypes.NumField1, False)
                 AutoDespatch = UpdateCustomerOrder(typOrder, False, False, typConnection, typRePriceConsignment)
             End If
         Catch ex As Exception
@@ -291,8 +290,8 @@ Partial Public Class clsCustomerOrder
             Dim dstExceptionTypes As DataSet
             ' Both exception type IDs are resolved from parameter text values and compared against
             ' each stored exception row for the order.
-            Dim lDuplicateImportExceptionTypeID As Long = Val(clsParamVar.GetValue(typConnection, "CUSTOMER_ORDER_IMPORT_EXCEPTION_TYPE", ReturnTypes.Txt, "DUPLICATE_REFERNCE_EXCEPTION", ReturnTypes.ID, False, False))
-            Dim lDuplicateCustomerRefImportExceptionTypeID As Long = Val(clsParamVar.GetValue(typConnection, "CUSTOMER_ORDER_IMPORT_EXCEPTION_TYPE", ReturnTypes.Txt, "DUPLICATE_CUSTOMER_REFERENCE_EXCEPTION", ReturnTypes.ID, False, False))
+            Dim lDuplicateImportExceptionTypeID As Long = Val(clsParamVar.GetValue(typConnection, "CUSTOMER_ORDER_IMPORT_EXCEPTION_TYPE", ReturnTypes.Code, "DUPLICATE_REFERNCE_EXCEPTION", ReturnTypes.ID, False, False))
+            Dim lDuplicateCustomerRefImportExceptionTypeID As Long = Val(clsParamVar.GetValue(typConnection, "CUSTOMER_ORDER_IMPORT_EXCEPTION_TYPE", ReturnTypes.Code, "DUPLICATE_CUSTOMER_REFERENCE_EXCEPTION", ReturnTypes.ID, False, False))
             typConnection.dbcConnector.ClearErrorException()
             sSQL = "Select CustomerOrderID, CustomerOrderImportExceptionTypeID From [CustomerOrderImportExceptions] Where CustomerOrderID =  " & typCustomerOrder.ID
             dstExceptionTypes = typConnection.dbcConnector.GetDataSet(sSQL)

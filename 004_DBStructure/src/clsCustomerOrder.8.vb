@@ -28,11 +28,11 @@ Partial Public Class clsCustomerOrder
 
                 ' The storage category is found by the parameter name CO_TPI, and its ID is
                 ' stored.
-                .DocumentStorageCatID = CLng(clsParamVar.GetNumericValue(typConnection, "DOCUMENT_STORAGE_CATEGORY", ReturnTypes.ID, "CO_TPI", ReturnTypes.Name, False, False))
+                .DocumentStorageCatID = CLng(clsParamVar.GetNumericValue(typConnection, "DOCUMENT_STORAGE_CATEGORY", ReturnTypes.ID, "CO_TPI", ReturnTypes.ID, False, False))
                 .DueDateText = ""
 
                 'TKT-0185906127 - Check client preference to store data in the Header Note oe the Footer.
-                If clsClientPreferences.GetClientPrefDefaultID("ALT_TPIPRINTFORMAT_CSV", typConnection) = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.Name) Then
+                If clsClientPreferences.GetClientPrefDefaultID("ALT_TPIPRINTFORMAT_CSV", typConnection) = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.ID) Then
                     .HeaderNote = typConnection.chlHandler.GetMLMessage("clsProcessCustomerOrder_TPIHeaderNote")
                     .FooterNote = typConnection.chlHandler.GetMLMessage("clsProcessCustomerOrder_TPIFooterNote", typCustomerOrder.JobReference)
                 Else
@@ -49,7 +49,7 @@ Partial Public Class clsCustomerOrder
                 .OurDebtorID = typCustomerOrder.CustomerID
                 .OurDocReferenceID = typCustomerOrder.ID
 
-                .OurDocReferenceType = clsParamVar.GetID(typConnection, "DOC_STORAGE_REF_TYPE", 18, ReturnTypes.NumericValue, False)
+                .OurDocReferenceType = clsParamVar.GetID(typConnection, "DOC_STORAGE_REF_TYPE", 18, ReturnTypes.NumField1, False)
 
                 .SubTotal = 0
                 .DiscountTotal = 0
@@ -65,7 +65,7 @@ Partial Public Class clsCustomerOrder
                 ' With the preference set, CustomerReference moves from order number to invoice
                 ' number, and the order's own Reference becomes the order number. Otherwise
                 ' JobReference is the invoice number.
-                If clsClientPreferences.GetClientPrefDefaultID("ALT_TPI_REFERENCE_FIELDS", typConnection) = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.Name) Then
+                If clsClientPreferences.GetClientPrefDefaultID("ALT_TPI_REFERENCE_FIELDS", typConnection) = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.ID) Then
                     .InvoiceNumber = typCustomerOrder.CustomerReference
                     .OrderNumber = typCustomerOrder.Reference
                 Else

@@ -197,9 +197,9 @@ Partial Public Class clsCustomerOrder
                 ' reports the error and the pricing code stays 0.
                 Dim strUniqueValue As String = clsParamVar.GetValue(typConnection _
                                                                      , "CHARGE_TYPE_FEATURES" _
-                                                                     , ReturnTypes.Value _
+                                                                     , ReturnTypes.ID _
                                                                      , typCustomerOrder.ChargeTypeID _
-                                                                     , ReturnTypes.Id _
+                                                                     , ReturnTypes.ID _
                                                                      , False _
                                                                      , False).ToString()
                 ' Val reads only the leading number in the text, and text that does not start

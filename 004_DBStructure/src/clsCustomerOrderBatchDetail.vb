@@ -358,7 +358,7 @@ Public Class clsCustomerOrderBatchDetail
                 "         " & clsCommonFunctions.GetSQL_MLField(typConnection, "Code", "WMS_BinLocation", "WMS_BinLocation_ML", "") & _
                 "END AS BinLocationCode " & _
                 ", CASE WHEN WMS_ProdWHBatchBin.BinLocationID = -99 THEN " & vbNewLine & _
-                "         " & typConnection.dbcConnector.Str2SQL(clsParamVar.GetValue(typConnection, "TRANSLATIONS", ReturnTypes.ID, "Short Stock location", ReturnTypes.Desc, False, False)) & vbNewLine & _
+                "         " & typConnection.dbcConnector.Str2SQL(clsParamVar.GetValue(typConnection, "TRANSLATIONS", ReturnTypes.ID, "Short Stock location", ReturnTypes.Description, False, False)) & vbNewLine & _
                 "ELSE " & vbNewLine & _
                 "         " & clsCommonFunctions.GetSQL_MLField(typConnection, "Description", "WMS_BinLocation", "WMS_BinLocation_ML", "") & _
                 "END AS BinLocationDesc " & _

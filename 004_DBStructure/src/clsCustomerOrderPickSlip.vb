@@ -105,7 +105,7 @@ Public Class clsCustomerOrderPickSlip
             For Each lCustomerOrderID In lstCustomerOrderIDs
                 lCustomerOrderStatus = clsCustomerOrder.GetCustomerOrderStatus(lCustomerOrderID, typConnection)
 
-                iCustomerOrderStatusType = clsParamVar.GetEnum(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", lCustomerOrderStatus, ReturnTypes.FieldsOnly)
+                iCustomerOrderStatusType = clsParamVar.GetEnum(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", lCustomerOrderStatus, ReturnTypes.NumField1)
                 Select Case iCustomerOrderStatusType
                     Case 1, 2
                         If Not AutoDespatch(lCustomerOrderID, typConnection, typRePriceConsignment) Then
@@ -1038,7 +1038,7 @@ Public Class clsCustomerOrderPickSlip
             typBinLocation.GetDetails(_typCustomerOrder.DispatchBinID, sDispatchBinCode, "", "", "", CType(1, AdvancedTextBox.eSearchField), typConnection.chlHandler)
             stbMessage.Replace("%PickTo%", HttpUtility.HtmlEncode(sDispatchBinCode))
 
-            Dim typParam As cls_Param = typConnection.prmParameters.GetParamClass("THIRD_PARTY_CARRIER", SearchParam_SortByTypes.SortID, CStr(_typCustomerOrder.CarrierID))
+            Dim typParam As cls_Param = typConnection.prmParameters.GetParamClass("THIRD_PARTY_CARRIER", SearchParam_SortByTypes.ID, CStr(_typCustomerOrder.CarrierID))
             ' %Carrier% is always cleared; carrier details go through the code and name
             ' placeholders.
             stbMessage.Replace("%Carrier%", "")

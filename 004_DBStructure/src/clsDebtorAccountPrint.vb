@@ -320,11 +320,11 @@ Public Class clsDebtorAccountPrint
             If _typDefaultValueVar Is Nothing Then
                 _typDefaultValueVar = New clsDefaultValueVar(_typConnection, "DEBTOR")
             End If
-            _bInvoiceDetsOnly = _typDefaultValueVar.GetValue_DefaultValue("STATEMENT_INVOICEONLY") = clsYesNoVar.GetValue(_typConnection, YesNoType.Yes, ReturnTypes.Value)
+            _bInvoiceDetsOnly = _typDefaultValueVar.GetValue_DefaultValue("STATEMENT_INVOICEONLY") = clsYesNoVar.GetValue(_typConnection, YesNoType.Yes, ReturnTypes.ID)
 
             Dim bIsAltSQLforLines As Boolean = _typDefaultValueVar.GetValue_DefaultValue("USE_ALTERNATE_SQL") = clsYesNoVar.Yes(_typConnection)
             Dim lAltFormatID As Long = _typDefaultValueVar.GetValue_DefaultValue("ALT_STATEMENT_PRINT_FIELD")
-            _bDebtorStatementTypesUsed = _typDefaultValueVar.GetValue_DefaultValue("USE_DEBTOR_STATEMENT_TYPE") = clsYesNoVar.GetValue(_typConnection, YesNoType.Yes, ReturnTypes.Value)
+            _bDebtorStatementTypesUsed = _typDefaultValueVar.GetValue_DefaultValue("USE_DEBTOR_STATEMENT_TYPE") = clsYesNoVar.GetValue(_typConnection, YesNoType.Yes, ReturnTypes.ID)
             If _bDebtorStatementTypesUsed = True Then
                 ' With statement types on, the debtor's own outstanding-invoices setting replaces
                 ' USE_ALTERNATE_SQL.

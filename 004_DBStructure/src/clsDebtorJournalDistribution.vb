@@ -202,7 +202,7 @@ Public Class clsDebtorJournalDistribution
 
                 ' The customer-group account is excluded only when the DEBTOR default
                 ' TRADEDEBTOR_BY_CUSTGROUP matches the Yes short text.
-                If Val(_typDebtorDefaults.GetValue("TRADEDEBTOR_BY_CUSTGROUP", EnumReturnValue.Value)) = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.ReturnShortText) Then
+                If Val(_typDebtorDefaults.GetValue("TRADEDEBTOR_BY_CUSTGROUP", EnumReturnValue.Value)) = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.ID) Then
                     ' GetCustomerGroup returns 0 when the journal has no group or the lookup
                     ' fails. The group IDs may then stay 0, and the clause at the group check
                     ' is not added.

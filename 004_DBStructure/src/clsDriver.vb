@@ -699,7 +699,7 @@ Public Class clsDriver
     Public Shared Function GetSQL_SetDriverStatus(ByVal lDriverID As Long, ByVal eStatus As Integer, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars) As String
         Dim sSQL As String = ""
         Try
-            Dim lActiveStatusID As Long = clsParamVar.GetID(typConnection, "DRIVER_STATUS", eStatus, LANTAVIA.Enums.ReturnTypes.NumericID, False)
+            Dim lActiveStatusID As Long = clsParamVar.GetID(typConnection, "DRIVER_STATUS", eStatus, LANTAVIA.Enums.ReturnTypes.NumField1, False)
             ' The trailing semicolon and line break let callers join several of these statements
             ' into one batch.
             sSQL = " UPDATE [TMS_Driver] SET [StatusID] = " & lActiveStatusID & " WHERE [ID] = " & lDriverID & "; " & vbCrLf

@@ -153,8 +153,8 @@ Public Class clsEDEABusiness
         typCreateBookingRequest.ProductType = "Container or Trailor"
         ' The commodity code and name come from the same parameter key, one as the value and one
         ' as the description.
-        typCreateBookingRequest.CommodityCode = clsParamVar.GetValue(typConnection, "B2B_COMMODITY", LANTAVIA.Enums.ReturnTypes.THERE, typConsignment.ExternalCommodityID, LANTAVIA.Enums.ReturnTypes.VALUE, False, False)
-        typCreateBookingRequest.CommodityName = clsParamVar.GetValue(typConnection, "B2B_COMMODITY", LANTAVIA.Enums.ReturnTypes.THERE, typConsignment.ExternalCommodityID, LANTAVIA.Enums.ReturnTypes.DESCRIPTION, False, False)
+        typCreateBookingRequest.CommodityCode = clsParamVar.GetValue(typConnection, "B2B_COMMODITY", LANTAVIA.Enums.ReturnTypes.ID, typConsignment.ExternalCommodityID, LANTAVIA.Enums.ReturnTypes.Code, False, False)
+        typCreateBookingRequest.CommodityName = clsParamVar.GetValue(typConnection, "B2B_COMMODITY", LANTAVIA.Enums.ReturnTypes.ID, typConsignment.ExternalCommodityID, LANTAVIA.Enums.ReturnTypes.Description, False, False)
 
         'Amounts and weight
         typCreateBookingRequest.ProductGrossWeight = rowConsign("GrossWeight")

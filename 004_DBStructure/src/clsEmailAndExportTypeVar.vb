@@ -7,7 +7,7 @@ Public Class clsEmailAndExportTypeVar
     ''' Nothing is cached in this class; every call goes through clsParamVar with the
     ''' "EXPORT_MAILING_TYPE" parameter group.
     ''' </summary>
-    Public Shared Function GetValue(ByVal eType As EnumEmailAndExportType, ByVal typConnection As IConnectionVars, Optional ByVal eField As ReturnTypes = ReturnTypes.Name) As String
+    Public Shared Function GetValue(ByVal eType As EnumEmailAndExportType, ByVal typConnection As IConnectionVars, Optional ByVal eField As ReturnTypes = ReturnTypes.Description) As String
         ' The enum joins the filter as its number, e.g. value 2 gives "NumField1 = 2".
         Return clsParamVar.GetValue(typConnection, "EXPORT_MAILING_TYPE", "NumField1 = " & eType, eField)
     End Function

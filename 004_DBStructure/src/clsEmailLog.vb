@@ -148,7 +148,7 @@ Public Class clsEmailLog
                 If Not clsEmailDocumentTemplate.IsExist_EmailTemplate(eEmailAndExportType, typConnection) Then
                     Dim sExportType As String
 
-                    sExportType = clsParamVar.GetValue(typConnection, "EXPORT_MAILING_TYPE", LANTAVIA.Enums.ReturnTypes.Value, eEmailAndExportType, LANTAVIA.Enums.ReturnTypes.Description)
+                    sExportType = clsParamVar.GetValue(typConnection, "EXPORT_MAILING_TYPE", LANTAVIA.Enums.ReturnTypes.NumField1, eEmailAndExportType, LANTAVIA.Enums.ReturnTypes.Description)
 
                     typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, typConnection.chlHandler.GetMLMessage("EmailTemplate_1", sExportType), MsgBoxStyle.Critical)
                     Return False
@@ -524,7 +524,7 @@ Public Class clsEmailLog
 
                 Case Else
                     'Generic email
-                    If clsParamVar.GetFlag(_typConnection, "EXPORT_MAILING_TYPE", LANTAVIA.Enums.ReturnTypes.Value, typEmailLogLine._HeaderEmailAndExportType, LANTAVIA.Enums.ReturnTypes.Flag) Then
+                    If clsParamVar.GetFlag(_typConnection, "EXPORT_MAILING_TYPE", LANTAVIA.Enums.ReturnTypes.NumField1, typEmailLogLine._HeaderEmailAndExportType, LANTAVIA.Enums.ReturnTypes.FlagField1) Then
                         ' Run types with no case of their own end up here, for example
                         ' ManifestWithConsignments, ManifestWithoutConsignments, ManifestSPA,
                         ' ConsignmentQuote and PurchaseCredit. They go to the generic sender only
@@ -801,7 +801,7 @@ Public Class clsEmailLog
 
                     Case Else
                         'generic email, directly go to attachment
-                        If clsParamVar.GetFlag(_typConnection, "EXPORT_MAILING_TYPE", LANTAVIA.Enums.ReturnTypes.Value, typEmailLogLines._HeaderEmailAndExportType, LANTAVIA.Enums.ReturnTypes.Flag) Then
+                        If clsParamVar.GetFlag(_typConnection, "EXPORT_MAILING_TYPE", LANTAVIA.Enums.ReturnTypes.NumField1, typEmailLogLines._HeaderEmailAndExportType, LANTAVIA.Enums.ReturnTypes.FlagField1) Then
                             Using clsEmail_GenericAttachment As New clsEmail_Generic
                                 lstAttachments = clsEmail_GenericAttachment.GetMailAttachments(typEmailLogLines, _typConnection, sOutputFolder)
                             End Using
@@ -1337,7 +1337,7 @@ Public Class clsEmailLog
             If Not IsClientPref_ConsignmentInTransitAlert() Then Exit Function
 
             Try
-                Dim lManifestStatusIn As Long = clsParamVar.GetID(_typConnection, "MANIFEST_STATUS", 1, LANTAVIA.Enums.ReturnTypes.Value)
+                Dim lManifestStatusIn As Long = clsParamVar.GetID(_typConnection, "MANIFEST_STATUS", 1, LANTAVIA.Enums.ReturnTypes.NumField1)
 
                 For Each _ConsignmentDetail In lstConsignmentDetails.Where(Function(f) f.ManifestStatusID = lManifestStatusIn And f.ManifestLineType = e_ManifestType.Delivery)
                     EmailConsignmentInTransitAlert(_ConsignmentDetail.ConsignmentID)
@@ -1687,7 +1687,7 @@ Public Class clsEmailLog
             Try
                 ' Pickup alerts mirror delivery alerts but select collection lines, again for the
                 ' MANIFEST_STATUS entry with value 1.
-                Dim lManifestStatusIn As Long = clsParamVar.GetID(_typConnection, "MANIFEST_STATUS", 1, LANTAVIA.Enums.ReturnTypes.Value)
+                Dim lManifestStatusIn As Long = clsParamVar.GetID(_typConnection, "MANIFEST_STATUS", 1, LANTAVIA.Enums.ReturnTypes.NumField1)
 
                 For Each _ConsignmentDetail In lstConsignmentDetails
                     If _ConsignmentDetail.ManifestStatusID = lManifestStatusIn And _ConsignmentDetail.ManifestLineType = e_ManifestType.Collection Then

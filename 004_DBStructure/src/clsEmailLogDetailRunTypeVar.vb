@@ -11,7 +11,7 @@ Public Class clsEmailLogDetailRunTypeVar
     ''' <param name="eField">The enum value for the data (description, value,...) requested following LANTAVIA.Enums.ReturnTypes</param>
     ''' <returns>Returns the requested data for the run type</returns>
     Public Shared Function GetValue(ByVal eType As LANTAVIA.Enums.EnumEmailLogDetailRunType, ByVal typConnection As IConnectionVars,
-                                    Optional ByVal eField As ReturnTypes = ReturnTypes.Value) As String
+                                    Optional ByVal eField As ReturnTypes = ReturnTypes.NumField1) As String
         ' The enum's numeric value selects the row in NumField1, so renumbering an enum member
         ' breaks the lookup. For example, a member with value 2 gives "NumField1 = 2".
         Dim strWhere As String = "NumField1 = " & Val(eType)
@@ -29,7 +29,7 @@ Public Class clsEmailLogDetailRunTypeVar
     Public Shared Function GetEnum(ByVal lID As Long, ByVal typConnection As IConnectionVars) As LANTAVIA.Enums.EnumEmailLogDetailRunType
         ' Reads the entry by lID through its English string value. CType does not check that the
         ' number is a defined enum member.
-        Dim eType As LANTAVIA.Enums.EnumEmailLogDetailRunType = CType(clsParamVar.GetEnum(typConnection, "EMAILLOGDETAIL_RUN_TYPE", lID, ReturnTypes.StringValueEnglish, False), LANTAVIA.Enums.EnumEmailLogDetailRunType)
+        Dim eType As LANTAVIA.Enums.EnumEmailLogDetailRunType = CType(clsParamVar.GetEnum(typConnection, "EMAILLOGDETAIL_RUN_TYPE", lID, ReturnTypes.NumField1, False), LANTAVIA.Enums.EnumEmailLogDetailRunType)
         Return eType
     End Function 'GetEnum
 

@@ -11,7 +11,7 @@ Public Class clsEmailLogHeaderStatusVar
     ''' <param name="eField">The enum value for the data (description, value,...) requested following LANTAVIA.Enums.ReturnTypes</param>
     ''' <returns>Returns the requested data for the status</returns>
     Public Shared Function GetValue(ByVal eStatus As LANTAVIA.Enums.EnumEmailLogStatus, ByVal typConnection As IConnectionVars,
-                                    Optional ByVal eField As ReturnTypes = ReturnTypes.Value) As String
+                                    Optional ByVal eField As ReturnTypes = ReturnTypes.NumField1) As String
         ' The parameter row is matched on the enum's numeric value, so enum numbering and stored
         ' NumField1 values must stay in step.
         Dim strWhere As String = "NumField1 = " & Val(eStatus)

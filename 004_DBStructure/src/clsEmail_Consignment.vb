@@ -33,7 +33,7 @@ Public Class clsEmail_Consignment
             sDepotCode = clsTMS_Depot.GetTMS_Depot(lDepotID, typConnection, False).Code
 
             Dim sFilename As String = ""
-            If typEmailLogLine.NumField1 = EnumEmailExportType.Print_LabelReport Then
+            If typEmailLogLine.NumField1 = EnumEmailAndExportType.Print_LabelReport Then
                 Dim hTable As New Hashtable
                 Dim dvData As DataView
                 dvData = clsMailMerge.GetMailMergeData(CType(typEmailLogLine._HeaderEmailAndExportType, EnumEmailAndExportType), typEmailLogLine.RefID, typConnection, 0)

@@ -96,9 +96,9 @@ Public Class clsEmail_ConsignmentAuditLog
             ' export.
             sCSVFlag = clsParamVar.GetFlag(typConnection,
                                             "EXPORT_MAILING_TYPE",
-                                            LANTAVIA.Enums.ReturnTypes.eCurrentDBValue,
+                                            LANTAVIA.Enums.ReturnTypes.NumField1,
                                             LANTAVIA.Enums.EnumEmailAndExportType.eConsignmentAuditLog_NonUse,
-                                            ReturnTypes.eDefaultValue)
+                                            ReturnTypes.FlagField1)
 
             If sCSVFlag = True Then
                 sMimeType = "text/csv"
@@ -118,9 +118,9 @@ Public Class clsEmail_ConsignmentAuditLog
                 ' The parameter value is passed to BuildExportDocument as its special parameters.
                 sSpecialParams = clsParamVar.GetValue(typConnection,
                                       "EXPORT_MAILING_TYPE",
-                                      LANTAVIA.Enums.ReturnTypes.eCurrentDBValue,
+                                      LANTAVIA.Enums.ReturnTypes.NumField1,
                                       LANTAVIA.Enums.EnumEmailAndExportType.eConsignmentAuditLog_NonUse,
-                                      ReturnTypes.eParameterValue)
+                                      ReturnTypes.NumField1)
 
                 ' A custom filename may still end in .pdf. The replace ignores case, so
                 ' "Audit.PDF" becomes "Audit.csv".
@@ -131,7 +131,7 @@ Public Class clsEmail_ConsignmentAuditLog
                 Dim lReportItemID As Long = clsParamVar.GetID(typConnection,
                                                                 "LANTAVIA_FORMS_REPORT_ITEM",
                                                                 LANTAVIA.Enums.enumLANTAVIAFormsReportItem.eBarcodeScanLog,
-                                                                ReturnTypes.eCurrentDBValue)
+                                                                ReturnTypes.NumField1)
 
                 ' A form linked directly to the report format wins. Otherwise, and only when the
                 ' barcode scan log report item is active, the active consignment PDF form of that
@@ -143,14 +143,14 @@ Public Class clsEmail_ConsignmentAuditLog
                 Else
                     If clsParamVar.GetFlag(typConnection,
                                             "LANTAVIA_FORMS_REPORT_ITEM",
-                                            LANTAVIA.Enums.ReturnTypes.eCurrentDBValue,
+                                            LANTAVIA.Enums.ReturnTypes.NumField1,
                                             LANTAVIA.Enums.enumLANTAVIAFormsReportItem.eBarcodeScanLog,
-                                            ReturnTypes.eActiveFlag) = True Then
+                                            ReturnTypes.FlagField1) = True Then
                         Dim sSQL As String = ""
                         sSQL = "WHERE Active=1 AND ReportItemID = " & CStr(lReportItemID) & " AND TypeID = " & CStr(clsParamVar.GetID(typConnection,
                                                                         "LANTAVIA_FORMS_TYPE",
                                                                         LANTAVIA.Enums.enumLANTAVIAFormsType.eConsignment_pdf,
-                                                                        ReturnTypes.eCurrentDBValue))
+                                                                        ReturnTypes.NumField1))
                         typMELNEREXForm = df.GetMELNEREX_Form(sSQL)
                     End If
                 End If
@@ -239,8 +239,8 @@ Public Class clsEmail_ConsignmentAuditLog
                 .ReplyTo = typEmailTemplate.ReplyTo
                 .RefNo = sRefNo
                 ' Status and group status both start as eATD.
-                .StatusID = clsEmailLogLineStatusVar.GetValue(LANTAVIA.Enums.EnumEmailLogDetailStatus.eATD, typConnection, LANTAVIA.Enums.ReturnTypes.eValueID)
-                .GroupStatusID = clsEmailLogLineStatusVar.GetValue(LANTAVIA.Enums.EnumEmailLogDetailStatus.eATD, typConnection, LANTAVIA.Enums.ReturnTypes.eValueID)
+                .StatusID = clsEmailLogLineStatusVar.GetValue(LANTAVIA.Enums.EnumEmailLogDetailStatus.eATD, typConnection, LANTAVIA.Enums.ReturnTypes.ID)
+                .GroupStatusID = clsEmailLogLineStatusVar.GetValue(LANTAVIA.Enums.EnumEmailLogDetailStatus.eATD, typConnection, LANTAVIA.Enums.ReturnTypes.ID)
                 .Subject = typEmailTemplate.Subject
                 .Subject = clsEmail_Common.ReplaceHashValues(.Subject, hshValues, typConnection)
                 ' Depot placeholders are replaced after the hash values. Replace is case-sensitive
@@ -273,7 +273,7 @@ Public Class clsEmail_ConsignmentAuditLog
                 typEmailLogLine.AddNewAddress(typdes.EmailAddress, clsParamVar.GetID(typConnection,
                                                                                     "EMAILLOGDETAIL_STATUS",
                                                                                     LANTAVIA.Enums.EnumEmailLogDetailStatus.eATD,
-                                                                                    LANTAVIA.Enums.ReturnTypes.eCurrentDBValue))
+                                                                                    LANTAVIA.Enums.ReturnTypes.NumField1))
 
             Next
 

@@ -97,8 +97,8 @@ Public Class clsEmail_ConsignmentInTransitAlert
             typEmailLogLine.RefNo = CStr(typConsignment.ID)
             typEmailLogLine.Sender = typEmailTemplate.Sender
             ' The line and its group both start in status New.
-            typEmailLogLine.StatusID = CLng(clsEmailLogLineStatusVar.GetValue(EnumEmailLogDetailStatus.New_, typConnection, ReturnTypes.Value))
-            typEmailLogLine.GroupStatusID = CLng(clsEmailLogLineStatusVar.GetValue(EnumEmailLogDetailStatus.New_, typConnection, ReturnTypes.Value))
+            typEmailLogLine.StatusID = CLng(clsEmailLogLineStatusVar.GetValue(EnumEmailLogDetailStatus.New_, typConnection, ReturnTypes.ID))
+            typEmailLogLine.GroupStatusID = CLng(clsEmailLogLineStatusVar.GetValue(EnumEmailLogDetailStatus.New_, typConnection, ReturnTypes.ID))
             typEmailLogLine.Subject = typEmailTemplate.Subject
             typEmailLogLine.Subject = clsEmail_Common.ReplaceHashValues(typEmailLogLine.Subject, clhVariableDict, typConnection)
             typEmailLogLine.Emailbody = typEmailTemplate._TemplateContent_HTML.ToString()

@@ -116,7 +116,7 @@ Public Class clsEmail_ConsignmentPOD
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, New Exception(typConnection.chlHandler.GetMLMessage("EmailTemplate_25", typDebtor.DebtorNo, receiver.EmailAddress)), vbCritical)
                     Continue For
                 End If
-                typEmailLogLine.AddNewAddress(receiver.EmailAddress, clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", EnumEmailLogDetailStatus.ImportedSuccessfully, ReturnTypes.ParamValue, False))
+                typEmailLogLine.AddNewAddress(receiver.EmailAddress, clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", EnumEmailLogDetailStatus.ImportedSuccessfully, ReturnTypes.NumField1, False))
             Next
 
         Catch ex As Exception

@@ -45,7 +45,7 @@ Public Class clsEmail_Invoice
             Dim strFilename As String = ""
             ' The run type is stored on the log line so attachment building can pick the matching
             ' report later.
-            Dim eInvoiceRunType As eInvoiceRunType = clsParamVar.GetEnum(typConnection, "INVOICE_RUN_TYPE", typInvoice.NumField10, ReturnTypes.Numeric, False)
+            Dim eInvoiceRunType As eInvoiceRunType = clsParamVar.GetEnum(typConnection, "INVOICE_RUN_TYPE", typInvoice.NumField10, ReturnTypes.NumField1, False)
             strFilename = GetFilename(typInvoice, typEmailTemplate, typConnection)
 
             typEmailLogLine.BCC = typEmailTemplate.BCCEmail
@@ -82,7 +82,7 @@ Public Class clsEmail_Invoice
                 If Email.EmailAddress.Trim = "" Then
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, New Exception(typConnection.chlHandler.GetMLMessage("EmailTemplate_18", typInvoice.ID, Email.EmailAddress)), MsgBoxStyle.Critical)
                 Else
-                    typEmailLogLine.AddNewAddress(Email.EmailAddress, clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", 4, ReturnTypes.Numeric, False))
+                    typEmailLogLine.AddNewAddress(Email.EmailAddress, clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", 4, ReturnTypes.NumField1, False))
                 End If
             Next
         Catch ex As Exception
@@ -118,13 +118,13 @@ Public Class clsEmail_Invoice
 
             ' LANTAVIA invoices share the invoice template. Any other record type is reported, and
             ' nothing is logged for it.
-            Select Case CType(clsParamVar.GetEnum(typConnection, "INVOICE_RECORD_TYPE", typInvoice.Type_InvCred, ReturnTypes.Numeric, False), eInvoiceRecordType)
+            Select Case CType(clsParamVar.GetEnum(typConnection, "INVOICE_RECORD_TYPE", typInvoice.Type_InvCred, ReturnTypes.NumField1, False), eInvoiceRecordType)
                 Case eInvoiceRecordType.Invoice, eInvoiceRecordType.LANTAVIA_Invoice
                     typEmailTemplate = clsEmailTemplate.GetEmailTemplate(EnumEmailAndExportType.Invoice, typInvoice.ID, typConnection, False, 0)
                 Case eInvoiceRecordType.CreditNote
                     typEmailTemplate = clsEmailTemplate.GetEmailTemplate(EnumEmailAndExportType.CreditNote, typInvoice.ID, typConnection, False, 0)
                 Case Else
-                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, New Exception(typConnection.chlHandler.GetMLMessage("EmailTemplate_26", CType(clsParamVar.GetEnum(typConnection, "INVOICE_RECORD_TYPE", typInvoice.Type_InvCred, ReturnTypes.Numeric, False), eInvoiceRecordType).ToString, CStr(typInvoice.ID))), MsgBoxStyle.Critical)
+                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, New Exception(typConnection.chlHandler.GetMLMessage("EmailTemplate_26", CType(clsParamVar.GetEnum(typConnection, "INVOICE_RECORD_TYPE", typInvoice.Type_InvCred, ReturnTypes.NumField1, False), eInvoiceRecordType).ToString, CStr(typInvoice.ID))), MsgBoxStyle.Critical)
                     Exit Try
             End Select
 
@@ -140,7 +140,7 @@ Public Class clsEmail_Invoice
             lstEmailReceivers = clsEmail_Common.GetDebtor_ReceiverEmail(typInvoice.CustID, typEmailTemplate.TemplateForID, typEmailTemplate.ReceiverEmailTypeID, typConnection)
 
             'Warehouse invoices also go to the client's email addresses
-            If clsParamVar.GetEnum(typConnection, "INVOICE_RUN_TYPE", CLng(typInvoice.NumField10), ReturnTypes.Numeric, False) = eInvoiceRunType.WMS AndAlso typInvoice.NumField6 > 0 Then
+            If clsParamVar.GetEnum(typConnection, "INVOICE_RUN_TYPE", CLng(typInvoice.NumField10), ReturnTypes.NumField1, False) = eInvoiceRunType.WMS AndAlso typInvoice.NumField6 > 0 Then
                 ' For WMS invoices NumField6 is used as the client ID. The client's default
                 ' address is added only when the client has no address of the receiver type.
                 Dim lstClientEmails As List(Of cls_Email) = clsEmail.GetEmails(ReferenceType.Client, CLng(typInvoice.NumField6), typConnection, typEmailTemplate.ReceiverEmailTypeID)
@@ -247,7 +247,7 @@ Public Class clsEmail_Invoice
                 Case eInvoiceRunType.Standard_invoice
                     typInvoice = clsInvoiceHeader.GetFMS_InvoiceHeader(lInvoiceID, typConnection)
 
-                    Select Case clsParamVar.GetEnum(typConnection, "INVOICE_RECORD_TYPE", typInvoice.Type_InvCred, ReturnTypes.Numeric, False)
+                    Select Case clsParamVar.GetEnum(typConnection, "INVOICE_RECORD_TYPE", typInvoice.Type_InvCred, ReturnTypes.NumField1, False)
                         Case eInvoiceRecordType.CreditNote
                             bPrintResult = PrintSingleInvoice(lInvoiceID, enumLANTAVIAFormsReportItem.CreditNote, sOutputFolder, sFilename, typConnection)
                         Case Else 'eInvoiceRecordType.Invoice, eInvoiceRecordType.Pro_Forma, eInvoiceRecordType.LANTAVIA_Invoice

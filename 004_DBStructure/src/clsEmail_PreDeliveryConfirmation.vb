@@ -95,7 +95,7 @@ Public Class clsEmail_PreDeliveryConfirmation
                     Continue For
                 End If
                 ' Every queued address starts as Pending.
-                typEmailLogLine.AddNewAddress(typDocEmail.EmailAddress, clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", EnumEmailLogDetailStatus.Pending, ReturnTypes.Enums, False))
+                typEmailLogLine.AddNewAddress(typDocEmail.EmailAddress, clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", EnumEmailLogDetailStatus.Pending, ReturnTypes.NumField1, False))
             Next
 
         Catch ex As Exception

@@ -84,7 +84,7 @@ Public Class clsEmail_ProFormaInvoice_SalesOrder
             For Each typDocEmail In typEmailReceivers
                 ' Blank addresses are skipped without a message.
                 If typDocEmail.EmailAddress.Trim = "" Then Continue For
-                typEmailLogLine.AddNewAddress(typDocEmail.EmailAddress, clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", EnumEmailLogDetailStatus.Pending, ReturnTypes.Enums, False))
+                typEmailLogLine.AddNewAddress(typDocEmail.EmailAddress, clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", EnumEmailLogDetailStatus.Pending, ReturnTypes.NumField1, False))
 
             Next
 

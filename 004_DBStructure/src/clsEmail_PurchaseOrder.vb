@@ -105,7 +105,7 @@ Public Class clsEmail_PurchaseOrder
                     If mail.EmailAddress.Trim = "" Then
                         typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod().Name, New Exception(typConnection.chlHandler.GetMLMessage("EmailTemplate_30", {typCreditor.Code, mail.EmailAddress})), MsgBoxStyle.Critical)
                     Else
-                        .AddNewAddress(mail.EmailAddress, clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", LANTAVIA.Enums.EnumEmailLogDetailStatus.Ready, LANTAVIA.Enums.ReturnTypes.Value, False))
+                        .AddNewAddress(mail.EmailAddress, clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", LANTAVIA.Enums.EnumEmailLogDetailStatus.Ready, LANTAVIA.Enums.ReturnTypes.NumField1, False))
                     End If
                 Next
             End With

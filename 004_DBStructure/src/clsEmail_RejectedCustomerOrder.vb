@@ -78,7 +78,7 @@ Public Class clsEmail_RejectedCustomerOrder
                 For Each mail As LANTAVIA.Entities.cls_Email In typEmailReceivers
                     ' Blank or whitespace-only addresses are skipped without a message.
                     If mail.EmailAddress.Trim <> "" Then
-                        .AddNewAddress(mail.EmailAddress, clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", LANTAVIA.Enums.EnumEmailLogDetailStatus.Ready, LANTAVIA.Enums.ReturnTypes.Value, False))
+                        .AddNewAddress(mail.EmailAddress, clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", LANTAVIA.Enums.EnumEmailLogDetailStatus.Ready, LANTAVIA.Enums.ReturnTypes.NumField1, False))
                     End If
                 Next
             End With

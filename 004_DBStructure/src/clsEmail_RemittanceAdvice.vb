@@ -84,7 +84,7 @@ Public Class clsEmail_RemittanceAdvice
                 If typEmailReceiver.EmailAddress.Trim = "" Then
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, New Exception(typConnection.chlHandler.GetMLMessage("EmailTemplate_20", {typCreditor.Code, typEmailReceiver.EmailAddress})), MsgBoxStyle.Critical)
                 Else
-                    typEmailLogLine.AddNewAddress(typEmailReceiver.EmailAddress, clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", EnumEmailLogDetailStatus.Readytobesent, ReturnTypes.Value, False))
+                    typEmailLogLine.AddNewAddress(typEmailReceiver.EmailAddress, clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", EnumEmailLogDetailStatus.Readytobesent, ReturnTypes.NumField1, False))
                 End If
             Next
         Catch ex As Exception

@@ -119,7 +119,7 @@ Public Class clsEmail_SalesOrderQuote
             typEmailLogLines.Add(typEmailLogLine)
             For Each typEmailReceiver As cls_Email In typEmailReceivers
                 If typEmailReceiver.EmailAddress.Trim <> "" Then
-                    typEmailLogLine.AddNewAddress(typEmailReceiver.EmailAddress, clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", EnumEmailLogDetailStatus.Readytobesent, ReturnTypes.Value, False))
+                    typEmailLogLine.AddNewAddress(typEmailReceiver.EmailAddress, clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", EnumEmailLogDetailStatus.Readytobesent, ReturnTypes.NumField1, False))
                 End If
             Next
         Catch ex As Exception

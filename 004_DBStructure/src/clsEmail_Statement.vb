@@ -104,7 +104,7 @@ Public Class clsEmail_Statement
                 If (Receiver.EmailAddress.Trim = "") Then
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, New Exception(typConnection.chlHandler.GetMLMessage("EmailTemplate_20", typDebtor.DebtorNo, Receiver.EmailAddress)), MsgBoxStyle.Critical)
                 Else
-                    typEmailLogLine.AddNewAddress(Receiver.EmailAddress, clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", EnumEmailLogDetailStatus.NEW_val, LANTAVIA.Enums.ReturnTypes.Value, False))
+                    typEmailLogLine.AddNewAddress(Receiver.EmailAddress, clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", EnumEmailLogDetailStatus.NEW_val, LANTAVIA.Enums.ReturnTypes.NumField1, False))
                 End If
             Next
 

@@ -97,7 +97,7 @@ Public Class clsEmail_StockOrder
             For Each Receiver As LANTAVIA.Entities.cls_Email In typEmailReceivers
                 ' Blank addresses are skipped without a message here.
                 If (Receiver.EmailAddress.Trim <> "") Then
-                    typEmailLogLine.AddNewAddress(Receiver.EmailAddress, clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", EnumEmailLogDetailStatus.NEW_val, LANTAVIA.Enums.ReturnTypes.Value, False))
+                    typEmailLogLine.AddNewAddress(Receiver.EmailAddress, clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", EnumEmailLogDetailStatus.NEW_val, LANTAVIA.Enums.ReturnTypes.NumField1, False))
                 End If
             Next
 

@@ -30,7 +30,7 @@ Public Class clsEmail_StockOrderQA
             If clsEmailTemplate.ValidateEmailTemplate(typEmailTemplate, typConnection) = False Then Exit Try
 
             Dim iReceiverReferenceTypeeNum As Long = typEmailTemplate._ReceiverReferenceTypeeNum
-            Dim typEmailExportToMailReceiver As cls_Parameter_Value = clsParamVar.GetClass(typConnection, "EXPORT_MAILING_TYPE", ReturnTypes.Only, enumEmailAndExportType, False)
+            Dim typEmailExportToMailReceiver As cls_Parameter_Value = clsParamVar.GetClass(typConnection, "EXPORT_MAILING_TYPE", ReturnTypes.NumField1, enumEmailAndExportType, False)
             ' When flag field 6 of this type's EXPORT_MAILING_TYPE parameter is 1, receivers come
             ' straight from the document. Otherwise they are found through the document's receiver
             ' reference, and a reference of 0 or less leaves the list empty.
@@ -94,8 +94,8 @@ HereExit:
                 .BCC = typEmailTemplate.BCCEmail
                 .ReplyTo = typEmailTemplate.ReplyTo
                 .Sender = typEmailTemplate.Sender
-                .StatusID = clsEmailLogLineStatusVar.GetValue(EnumEmailLogDetailStatus.PendingSend, typConnection, ReturnTypes.ImportID)
-                .GroupStatusID = clsEmailLogLineStatusVar.GetValue(EnumEmailLogDetailStatus.PendingSend, typConnection, ReturnTypes.ImportID)
+                .StatusID = clsEmailLogLineStatusVar.GetValue(EnumEmailLogDetailStatus.PendingSend, typConnection, ReturnTypes.ID)
+                .GroupStatusID = clsEmailLogLineStatusVar.GetValue(EnumEmailLogDetailStatus.PendingSend, typConnection, ReturnTypes.ID)
 
                 .Subject = typEmailTemplate.Subject
                 .Subject = clsEmail_Common.ReplaceHashValues(.Subject, htbFields, typConnection)
@@ -120,7 +120,7 @@ HereExit:
             For Each typMail In typEmailReceivers
                 ' Blank addresses are skipped here without any message.
                 If typMail.EmailAddress.Trim <> "" Then
-                    typEmailLogLine.AddNewAddress(typMail.EmailAddress, clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", EnumEmailLogDetailStatus.PendingSend, ReturnTypes.Only, False))
+                    typEmailLogLine.AddNewAddress(typMail.EmailAddress, clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", EnumEmailLogDetailStatus.PendingSend, ReturnTypes.NumField1, False))
                 End If
             Next
 
@@ -144,10 +144,10 @@ HereExit:
             Dim toolID As Long
             Dim LANTAVIAFormsReportItem As enumLANTAVIAFormsReportItem
             Dim setCriteria As String = ""
-            If clsParamVar.GetFlag(typConnection, "EXPORT_MAILING_TYPE", ReturnTypes.Only, typEmailLogLines._HeaderEmailAndExportType, ReturnTypes.CriteriaField, False) = True Then
-                toolID = Convert.ToInt64(clsParamVar.GetNumericValue(typConnection, "EXPORT_MAILING_TYPE", ReturnTypes.Only, typEmailLogLines._HeaderEmailAndExportType, ReturnTypes.MaxValue, False, False))
-                LANTAVIAFormsReportItem = clsParamVar.GetEnum(typConnection, "LANTAVIA_FORMS_REPORT_ITEM", toolID, ReturnTypes.Only, False)
-                setCriteria = clsParamVar.GetValue(typConnection, "EXPORT_MAILING_TYPE", ReturnTypes.Only, typEmailLogLines._HeaderEmailAndExportType, ReturnTypes.ValueField, False, False)
+            If clsParamVar.GetFlag(typConnection, "EXPORT_MAILING_TYPE", ReturnTypes.NumField1, typEmailLogLines._HeaderEmailAndExportType, ReturnTypes.FlagField1, False) = True Then
+                toolID = Convert.ToInt64(clsParamVar.GetNumericValue(typConnection, "EXPORT_MAILING_TYPE", ReturnTypes.NumField1, typEmailLogLines._HeaderEmailAndExportType, ReturnTypes.ID, False, False))
+                LANTAVIAFormsReportItem = clsParamVar.GetEnum(typConnection, "LANTAVIA_FORMS_REPORT_ITEM", toolID, ReturnTypes.NumField1, False)
+                setCriteria = clsParamVar.GetValue(typConnection, "EXPORT_MAILING_TYPE", ReturnTypes.NumField1, typEmailLogLines._HeaderEmailAndExportType, ReturnTypes.NumField1, False, False)
             End If
 
 
@@ -158,7 +158,7 @@ HereExit:
 
             sFilename = typEmailLogLines.TextField3
             If sFilename = "" Then
-                sFilename = clsParamVar.GetValue(typConnection, "EXPORT_MAILING_TYPE", ReturnTypes.Only, typEmailLogLines._HeaderEmailAndExportType, ReturnTypes.Name, False, False)
+                sFilename = clsParamVar.GetValue(typConnection, "EXPORT_MAILING_TYPE", ReturnTypes.NumField1, typEmailLogLines._HeaderEmailAndExportType, ReturnTypes.Description, False, False)
                 sFilename &= ".pdf"
             End If
             ' This check ignores case, so a stored name ending in ".PDF" gets no second extension.

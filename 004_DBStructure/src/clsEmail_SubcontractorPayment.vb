@@ -38,8 +38,8 @@ Public Class clsEmail_SubcontractorPayment
                 ' are filled. The body is taken from the template without merging.
                 .Subject = Replace(.Subject, "<<PAYMENTNO>>", typSubcontractorPayment.PaymentNo)
                 .Subject = Replace(.Subject, "<<CREDITORCODE>>", typCreditor.Code)
-                .StatusID = clsEmailLogLineStatusVar.GetValue(EnumEmailLogDetailStatus.PendingSend, typConnection, ReturnTypes.ImportID)
-                .GroupStatusID = clsEmailLogLineStatusVar.GetValue(EnumEmailLogDetailStatus.PendingSend, typConnection, ReturnTypes.ImportID)
+                .StatusID = clsEmailLogLineStatusVar.GetValue(EnumEmailLogDetailStatus.PendingSend, typConnection, ReturnTypes.ID)
+                .GroupStatusID = clsEmailLogLineStatusVar.GetValue(EnumEmailLogDetailStatus.PendingSend, typConnection, ReturnTypes.ID)
 
                 .TextField3 = sFilename
                 .SendAsOneEmail = typEmailTemplate.SendAsOneEmail
@@ -54,7 +54,7 @@ Public Class clsEmail_SubcontractorPayment
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, New Exception(typConnection.chlHandler.GetMLMessage("EmailTemplate_36", New String() {typSubcontractorPayment.ID, typMail.EmailAddress})), MsgBoxStyle.Critical)
                 Else
 
-                    typEmailLogLine.AddNewAddress(typMail.EmailAddress, clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", EnumEmailLogDetailStatus.PendingSend, ReturnTypes.Only, False))
+                    typEmailLogLine.AddNewAddress(typMail.EmailAddress, clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", EnumEmailLogDetailStatus.PendingSend, ReturnTypes.NumField1, False))
                 End If
             Next
 

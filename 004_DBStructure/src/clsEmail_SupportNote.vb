@@ -46,8 +46,8 @@ Public Class clsEmail_SupportNote
                 .Subject = Replace(.Subject, "<<ISSUENO>>", typSupportNote.TxnNo, , , CompareMethod.Text)
                 .Subject = Replace(.Subject, "<<CUSTOMERCODE>>", sDebtorCode, , , CompareMethod.Text)
                 .Subject = Replace(.Subject, "<<CUSTOMERNAME>>", sDebtorName, , , CompareMethod.Text)
-                .StatusID = clsEmailLogLineStatusVar.GetValue(EnumEmailLogDetailStatus.PendingSend, typConnection, ReturnTypes.ImportID)
-                .GroupStatusID = clsEmailLogLineStatusVar.GetValue(EnumEmailLogDetailStatus.PendingSend, typConnection, ReturnTypes.ImportID)
+                .StatusID = clsEmailLogLineStatusVar.GetValue(EnumEmailLogDetailStatus.PendingSend, typConnection, ReturnTypes.ID)
+                .GroupStatusID = clsEmailLogLineStatusVar.GetValue(EnumEmailLogDetailStatus.PendingSend, typConnection, ReturnTypes.ID)
 
                 .TextField3 = sFilename
                 .SendAsOneEmail = typEmailTemplate.SendAsOneEmail
@@ -61,7 +61,7 @@ Public Class clsEmail_SupportNote
                 If typMail.EmailAddress.Trim = "" Then
                     typConnection.chlHandler.MLMsg_Handler("EmailTemplate_39", typSupportNote.ID, New String() {typMail.EmailAddress})
                 Else
-                    typEmailLogLine.AddNewAddress(typMail.EmailAddress, clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", EnumEmailLogDetailStatus.PendingSend, ReturnTypes.Only, False))
+                    typEmailLogLine.AddNewAddress(typMail.EmailAddress, clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", EnumEmailLogDetailStatus.PendingSend, ReturnTypes.NumField1, False))
                 End If
             Next
 

@@ -161,10 +161,10 @@ Public Class clsEvent
 
         ' The enum value is mapped to the EVENTTYPE parameter's primary key, and that key is what
         ' gets stored in EventTypeID.
-        Dim lEventTypeID As Long = clsParamVar.GetID(typConnection, "EVENTTYPE", eventType, ReturnTypes.PK, False)
+        Dim lEventTypeID As Long = clsParamVar.GetID(typConnection, "EVENTTYPE", eventType, ReturnTypes.NumField1, False)
         typEvent.EventTypeID = lEventTypeID
         typEvent.ReferenceID = lReferenceID
-        Dim lReferenceType As Long = clsParamVar.GetID(typConnection, "REFERENCE_TYPE", eRefType, ReturnTypes.PK, False)
+        Dim lReferenceType As Long = clsParamVar.GetID(typConnection, "REFERENCE_TYPE", eRefType, ReturnTypes.NumField1, False)
         typEvent.ReferenceTypeID = lReferenceType
         typEvent.UserID = typConnection.chlHandler.UserID
 
@@ -177,7 +177,7 @@ Public Class clsEvent
         typEvent.NotificationEnabled = CInt(bCreateNotification AndAlso bProcNotification)
 
         'Set Event Param and get Delay Param
-        Dim decDelay As Decimal = clsParamVar.GetNumericValue(typConnection, "EVENTTYPE", ReturnTypes.PK, eventType, ReturnTypes.NumericValue, False, False)
+        Dim decDelay As Decimal = clsParamVar.GetNumericValue(typConnection, "EVENTTYPE", ReturnTypes.NumField1, eventType, ReturnTypes.NumField1, False, False)
         ' Convert.ToInt64 on a Decimal rounds to the nearest whole number, and halves go to the
         ' even neighbour. A delay of 2.5 becomes 2, 3.5 becomes 4, and 10.4 becomes 10.
         typEvent.ReportingDelaySeconds = Convert.ToInt64(decDelay)
@@ -654,16 +654,16 @@ Public Class clsEvent
                             ' planning list.
                             lConsignmentID = drwRow("ConsignmentID")
 
-                            ' Pickup, Transfer and VanToVanTransfer give PickupAdded. Delivery,
-                            ' Run and DeliveryCollection give DeliveryAdded, and Linehaul gives
-                            ' LinehaulAdded. Rows on any other manifest type write nothing, but
+                            ' Pickup, Transfer and VanToVanTransfer give AddedToLocalManifestForPickup. Delivery,
+                            ' Run and DeliveryCollection give AddedToLocalManifestForDelivery, and Linehaul gives
+                            ' AddedToLineHaulManifest. Rows on any other manifest type write nothing, but
                             ' the method still returns True.
                             If eManifestType = e_ManifestType.Pickup Or eManifestType = e_ManifestType.Transfer Or eManifestType = e_ManifestType.VanToVanTransfer Then
-                                CreateConsignmentEvent(eEventType.PickupAdded, lConsignmentID, lCNItemLineID, lManifestID, eventGuid, typConnection, bWithinTransaction)
+                                CreateConsignmentEvent(eEventType.AddedToLocalManifestForPickup, lConsignmentID, lCNItemLineID, lManifestID, eventGuid, typConnection, bWithinTransaction)
                             ElseIf eManifestType = e_ManifestType.Delivery Or eManifestType = e_ManifestType.Run Or eManifestType = e_ManifestType.DeliveryCollection Then
-                                CreateConsignmentEvent(eEventType.DeliveryAdded, lConsignmentID, lCNItemLineID, lManifestID, eventGuid, typConnection, bWithinTransaction)
+                                CreateConsignmentEvent(eEventType.AddedToLocalManifestForDelivery, lConsignmentID, lCNItemLineID, lManifestID, eventGuid, typConnection, bWithinTransaction)
                             ElseIf eManifestType = e_ManifestType.Linehaul Then
-                                CreateConsignmentEvent(eEventType.LinehaulAdded, lConsignmentID, lCNItemLineID, lManifestID, eventGuid, typConnection, bWithinTransaction)
+                                CreateConsignmentEvent(eEventType.AddedToLineHaulManifest, lConsignmentID, lCNItemLineID, lManifestID, eventGuid, typConnection, bWithinTransaction)
                             End If
 
                         Next
@@ -675,11 +675,11 @@ Public Class clsEvent
             Else
                 Dim eventGuid As Guid = Guid.NewGuid
                 If eManifestType = e_ManifestType.Pickup Or eManifestType = e_ManifestType.Transfer Or eManifestType = e_ManifestType.VanToVanTransfer Then
-                    CreateConsignmentEvent(eEventType.PickupAdded, lConsignmentID, 0, lManifestID, eventGuid, typConnection, bWithinTransaction)
+                    CreateConsignmentEvent(eEventType.AddedToLocalManifestForPickup, lConsignmentID, 0, lManifestID, eventGuid, typConnection, bWithinTransaction)
                 ElseIf eManifestType = e_ManifestType.Delivery Or eManifestType = e_ManifestType.Run Or eManifestType = e_ManifestType.DeliveryCollection Then
-                    CreateConsignmentEvent(eEventType.DeliveryAdded, lConsignmentID, 0, lManifestID, eventGuid, typConnection, bWithinTransaction)
+                    CreateConsignmentEvent(eEventType.AddedToLocalManifestForDelivery, lConsignmentID, 0, lManifestID, eventGuid, typConnection, bWithinTransaction)
                 ElseIf eManifestType = e_ManifestType.Linehaul Then
-                    CreateConsignmentEvent(eEventType.LinehaulAdded, lConsignmentID, 0, lManifestID, eventGuid, typConnection, bWithinTransaction)
+                    CreateConsignmentEvent(eEventType.AddedToLineHaulManifest, lConsignmentID, 0, lManifestID, eventGuid, typConnection, bWithinTransaction)
                 End If
 
             End If
@@ -899,7 +899,7 @@ Public Class clsEvent
                 Return EnumEmailAndExportType.Generic
             Case eEventType.Charge
                 Return EnumEmailAndExportType.Charge
-            Case eEventType.PickupAdded
+            Case eEventType.AddedToLocalManifestForPickup
                 Return EnumEmailAndExportType.PickupAdded
             Case eEventType.Pickup
                 Return EnumEmailAndExportType.Pickup
@@ -911,13 +911,13 @@ Public Class clsEvent
                 Return EnumEmailAndExportType.Delivery
             Case eEventType.DeliveryRun
                 Return EnumEmailAndExportType.DeliveryRun
-            Case eEventType.DeliveryAdded
+            Case eEventType.AddedToLocalManifestForDelivery
                 Return EnumEmailAndExportType.DeliveryAdded
             Case eEventType.LinehaulDepart
                 Return EnumEmailAndExportType.LinehaulDepart
             Case eEventType.LinehaulArrive
                 Return EnumEmailAndExportType.LinehaulArrive
-            Case eEventType.LinehaulAdded
+            Case eEventType.AddedToLineHaulManifest
                 Return EnumEmailAndExportType.LinehaulAdded
             Case eEventType.StockOrderAdded
                 Return EnumEmailAndExportType.StockOrderAdded
@@ -964,7 +964,7 @@ Public Class clsEvent
             Case EnumEmailAndExportType.Charge
                 Return eEventType.Charge
             Case EnumEmailAndExportType.PickupAdded
-                Return eEventType.PickupAdded
+                Return eEventType.AddedToLocalManifestForPickup
             Case EnumEmailAndExportType.Pickup
                 Return eEventType.Pickup
             Case EnumEmailAndExportType.InTransit
@@ -976,13 +976,13 @@ Public Class clsEvent
             Case EnumEmailAndExportType.DeliveryRun
                 Return eEventType.DeliveryRun
             Case EnumEmailAndExportType.DeliveryAdded
-                Return eEventType.DeliveryAdded
+                Return eEventType.AddedToLocalManifestForDelivery
             Case EnumEmailAndExportType.LinehaulDepart
                 Return eEventType.LinehaulDepart
             Case EnumEmailAndExportType.LinehaulArrive
                 Return eEventType.LinehaulArrive
             Case EnumEmailAndExportType.LinehaulAdded
-                Return eEventType.LinehaulAdded
+                Return eEventType.AddedToLineHaulManifest
             Case EnumEmailAndExportType.StockOrderAdded
                 Return eEventType.StockOrderAdded
             Case EnumEmailAndExportType.StockOrderClosed

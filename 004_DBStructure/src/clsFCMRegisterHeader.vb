@@ -462,7 +462,7 @@ Public Class clsFCMRegisterHeader
 
                 ' Restricts matches to registers whose StatusID equals the parameter-row ID mapped
                 ' to RegisterExtractCreated.
-                strSQL &= " AND StatusID = " & clsFCMRegister.typFCMRegisterStatusVar.GetValue(eFCMRegisterStatus.RegisterExtractCreated, LANTAVIA.Enums.ReturnTypes.eReturnID, typConnection)
+                strSQL &= " AND StatusID = " & clsFCMRegister.typFCMRegisterStatusVar.GetValue(eFCMRegisterStatus.RegisterExtractCreated, LANTAVIA.Enums.ReturnTypes.ID, typConnection)
             End If
 
             dtsFCMRegisters = chlHandler.DatabaseObject.GetDataSet(strSQL)

@@ -113,7 +113,7 @@ Public Class clsFieldValidation
 						Dim txtBaseTextBox As BaseTextBox = txtTextbox
 						' NumField2 is mapped through FIELD_VALIDATION_TYPE. NON_EMPTY sets
 						' nothing here and is checked only on save.
-						Dim enumReturn = clsParamVar.GetEnum(typConnection, "FIELD_VALIDATION_TYPE", typParam.NumField2, ReturnTypes.EnumValue, False)
+						Dim enumReturn = clsParamVar.GetEnum(typConnection, "FIELD_VALIDATION_TYPE", typParam.NumField2, ReturnTypes.NumField1, False)
 						Select Case enumReturn
 							Case EnumFieldValidationType.MAXLENGTH
 								' If several rows of one type exist, the last one read wins.
@@ -176,7 +176,7 @@ Public Class clsFieldValidation
 				Select Case txtTextbox.GetType.Name.ToUpper
 					Case "STDTEXTBOX", "ADVANCEDTEXTBOX"
 						Dim txtBaseTextBox As BaseTextBox = txtTextbox
-						Dim enumReturn = clsParamVar.GetEnum(typConnection, "FIELD_VALIDATION_TYPE", typParam.NumField2, ReturnTypes.EnumValue, False)
+						Dim enumReturn = clsParamVar.GetEnum(typConnection, "FIELD_VALIDATION_TYPE", typParam.NumField2, ReturnTypes.NumField1, False)
 						Select Case enumReturn
 							Case EnumFieldValidationType.MAXLENGTH
 								' With a limit of 10, a 10-character text passes and 11 characters

@@ -34,19 +34,19 @@ Public Class clsGS1Barcode
                 ' The 2-character prefix is tried first. A configured 2-character code therefore
                 ' wins over any 3-character code that starts with the same two characters.
                 sPrefix = Left(sBarcode, 2)
-                lGS1Prefix = Val(clsParamVar.GetValue(typConnection, "GS1_PREFIX", LANTAVIA.Enums.ReturnTypes.PARAM_CODE, sPrefix, LANTAVIA.Enums.ReturnTypes.PARAM_NUM_LN_4, False, False))
+                lGS1Prefix = Val(clsParamVar.GetValue(typConnection, "GS1_PREFIX", LANTAVIA.Enums.ReturnTypes.Code, sPrefix, LANTAVIA.Enums.ReturnTypes.NumField4, False, False))
                 If lGS1Prefix = 0 Then
                     sPrefix = Left(sBarcode, 3)
-                    lGS1Prefix = Val(clsParamVar.GetValue(typConnection, "GS1_PREFIX", LANTAVIA.Enums.ReturnTypes.PARAM_CODE, sPrefix, LANTAVIA.Enums.ReturnTypes.PARAM_NUM_LN_4, False, False))
+                    lGS1Prefix = Val(clsParamVar.GetValue(typConnection, "GS1_PREFIX", LANTAVIA.Enums.ReturnTypes.Code, sPrefix, LANTAVIA.Enums.ReturnTypes.NumField4, False, False))
                 End If
                 ' Val gives 0 for an unknown prefix. Parsing stops there, and any remaining text
                 ' is ignored.
                 If lGS1Prefix = 0 Then Exit Do
 
-                dataType = Val(clsParamVar.GetValue(typConnection, "GS1_PREFIX", LANTAVIA.Enums.ReturnTypes.PARAM_NUM_LN_4, lGS1Prefix, LANTAVIA.Enums.ReturnTypes.PARAM_NUM_LN_2, False, False))
-                length = clsParamVar.GetValue(typConnection, "GS1_PREFIX", LANTAVIA.Enums.ReturnTypes.PARAM_NUM_LN_4, lGS1Prefix, LANTAVIA.Enums.ReturnTypes.PARAM_NUM_LN_3, False, False)
-                hasDecimalSeparator = Val(clsParamVar.GetValue(typConnection, "GS1_PREFIX", LANTAVIA.Enums.ReturnTypes.PARAM_NUM_LN_4, lGS1Prefix, LANTAVIA.Enums.ReturnTypes.PARAM_NUM_LN_6, False, False))
-                Select Case clsParamVar.GetEnum(typConnection, "DATA_TYPE", dataType, LANTAVIA.Enums.ReturnTypes.PARAM_NUM_LN_2, False)
+                dataType = Val(clsParamVar.GetValue(typConnection, "GS1_PREFIX", LANTAVIA.Enums.ReturnTypes.NumField4, lGS1Prefix, LANTAVIA.Enums.ReturnTypes.NumField2, False, False))
+                length = clsParamVar.GetValue(typConnection, "GS1_PREFIX", LANTAVIA.Enums.ReturnTypes.NumField4, lGS1Prefix, LANTAVIA.Enums.ReturnTypes.NumField3, False, False)
+                hasDecimalSeparator = Val(clsParamVar.GetValue(typConnection, "GS1_PREFIX", LANTAVIA.Enums.ReturnTypes.NumField4, lGS1Prefix, LANTAVIA.Enums.ReturnTypes.NumField6, False, False))
+                Select Case clsParamVar.GetEnum(typConnection, "DATA_TYPE", dataType, LANTAVIA.Enums.ReturnTypes.NumField2, False)
                     Case LANTAVIA.Enums.GS1DataType.VARIABLE_DATE
                         ' A configured length of 6 means yyMMdd; any other length is read as
                         ' yyyyMMdd. Text that does not parse as a date throws, the handler reports
@@ -84,8 +84,8 @@ Public Class clsGS1Barcode
 
                 ' sValue and dtmBarcode carry over between passes. Each prefix's LANTAVIA field must
                 ' therefore match its data type, or a value from an earlier prefix is stored.
-                lantaviaField = Val(clsParamVar.GetValue(typConnection, "GS1_PREFIX", LANTAVIA.Enums.ReturnTypes.PARAM_NUM_LN_4, lGS1Prefix, LANTAVIA.Enums.ReturnTypes.PARAM_NUM_LN_5, False, False))
-                Select Case clsParamVar.GetEnum(typConnection, "LANTAVIA_FIELD", lantaviaField, LANTAVIA.Enums.ReturnTypes.PARAM_NUM_LN_2, False)
+                lantaviaField = Val(clsParamVar.GetValue(typConnection, "GS1_PREFIX", LANTAVIA.Enums.ReturnTypes.NumField4, lGS1Prefix, LANTAVIA.Enums.ReturnTypes.NumField5, False, False))
+                Select Case clsParamVar.GetEnum(typConnection, "LANTAVIA_FIELD", lantaviaField, LANTAVIA.Enums.ReturnTypes.NumField2, False)
                     Case LANTAVIA.Enums.GS1LANTAVIAField.PRODUCT_CODE
                         typGS1Barcode.ProductCode = sValue
                         typGS1Barcode.HasProductCode = True

@@ -23,7 +23,7 @@ Public Class clsGetDetails
 
             _sPricingName = sPricingName
 
-            objParam = clsParamVar.GetClass(typConnection, "PRICING_TABLE", ReturnTypes.ReturnByText, sPricingName, False)
+            objParam = clsParamVar.GetClass(typConnection, "PRICING_TABLE", ReturnTypes.Description, sPricingName, False)
 
             ' If the parameter lookup fails, the query stays empty and GetDetails returns False.
             _sSQLGetDetails = objParam.TextField5
@@ -69,14 +69,14 @@ Public Class clsGetDetails
             dtsDataSet = chlHandler.DatabaseObject.GetDataSet(strSQL)
 
             Select Case chlHandler.DatabaseObject.DatasetIsEmpty(dtsDataSet)
-                Case DatasetResult.NO_RECORDS
+                Case TrueFalseErrorType.True
                     Return False
 
-                Case DatasetResult.ERROR
+                Case TrueFalseErrorType.Error
                     chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, chlHandler.DatabaseObject.GetErrorException)
                     Return False
 
-                Case DatasetResult.OK
+                Case TrueFalseErrorType.False
                     ' More than one match counts as not found, and the ByRef values are left
                     ' unchanged.
                     If dtsDataSet.Tables(0).Rows.Count > 1 Then

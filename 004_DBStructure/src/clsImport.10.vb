@@ -221,11 +221,11 @@ Partial Public Class clsImport
             If typFieldTemplate Is Nothing Then Exit Try
             'Not Pricing required here
             If typFieldTemplate.Pricing Is Nothing Then Exit Try
-            If typFieldTemplate.Pricing.PricingTableType = enumPricingTableType.NoPricingUsed Then Exit Try
+            If typFieldTemplate.Pricing.PricingTableType = enumPricingTableType.None Then Exit Try
 
             If typValidationVars.typPCVar Is Nothing Then Exit Try
 
-            typValidationVars.eIndirectlyRequiredTableType = enumPricingTableType.NoPricingUsed 'reset
+            typValidationVars.eIndirectlyRequiredTableType = enumPricingTableType.None 'reset
             Dim lstPricingTableTypes As List(Of enumPricingTableType) = (From ct As cls_PricingTable In typValidationVars.typPCVar.CodeTablesList
                                                                          Select ct.TableTypeEnum).ToList
             bReturn = lstPricingTableTypes.Contains(typFieldTemplate.Pricing.PricingTableType)

@@ -72,7 +72,7 @@ Partial Public Class clsImport
             ' An empty or missing list returns False without prompting.
             If lstPricingRows Is Nothing OrElse lstPricingRows.Count = 0 Then Return False
             If Not bSuppressConfirmationMessage Then
-                Dim sNewPricingCodeName As String = clsParamVar.GetValue(_typConnection, "PRICING_CODE", ReturnTypes.Value, _typTemplateName._OverallPricingCodeID)
+                Dim sNewPricingCodeName As String = clsParamVar.GetValue(_typConnection, "PRICING_CODE", ReturnTypes.ID, _typTemplateName._OverallPricingCodeID)
                 Dim eMsgBoxResult As MsgBoxResult
                 If sNewPricingCodeName <> "" Then
                     eMsgBoxResult = _typConnection.chlHandler.MLMsg_Handler("clsImport_Pricing_1", MsgBoxStyle.Critical Or MsgBoxStyle.Question Or MsgBoxStyle.OkCancel, sNewPricingCodeName)

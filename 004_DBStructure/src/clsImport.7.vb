@@ -64,13 +64,13 @@ Partial Public Class clsImport
             End If
 
             ' The default is read as a number and compared with the numeric value of Yes.
-            _bShowTaxInclusive = Val(_typDefaultCreditorInvoice.GetValue("SHOW_TAXINCLUSIVE", EnumReturnValue._Value)) = clsYesNoVar.GetValue(_typConnection, YesNoType._Yes, ReturnTypes._Value)
-            _bAutoInvoice = Val(_typDefaultCreditorInvoice.GetValue("AUTO_CREDITORINVOICENO", EnumReturnValue._Value)) = clsYesNoVar.GetValue(_typConnection, YesNoType._Yes, ReturnTypes._Value)
+            _bShowTaxInclusive = Val(_typDefaultCreditorInvoice.GetValue("SHOW_TAXINCLUSIVE", EnumReturnValue._Value)) = clsYesNoVar.GetValue(_typConnection, YesNoType._Yes, ReturnTypes.ID)
+            _bAutoInvoice = Val(_typDefaultCreditorInvoice.GetValue("AUTO_CREDITORINVOICENO", EnumReturnValue._Value)) = clsYesNoVar.GetValue(_typConnection, YesNoType._Yes, ReturnTypes.ID)
 
             ProgressReset(_dtImportedData.Rows.Count)
 
             '' Defect: 4246
-            Dim GL_Format As Integer = Convert.ToInt32(clsParamVar.GetNumericValue(_typConnection, "GL_FORMATS", ReturnTypes._Default, "GL_FORMAT", ReturnTypes._NumField1, False, False))
+            Dim GL_Format As Integer = Convert.ToInt32(clsParamVar.GetNumericValue(_typConnection, "GL_FORMATS", ReturnTypes.Code, "GL_FORMAT", ReturnTypes.NumField1, False, False))
             '' Defect: 4246
 
             For Each row As DataRow In _dtImportedData.Rows

@@ -328,9 +328,9 @@ Partial Public Class clsImport
         Dim bReturn As Boolean = False
         Try
             ' Parameter ids are looked up once, before the loop.
-            Dim lodoTypeID As Long = _typConnection.prmParameters.GetParamID("ODOMETER_READ_TYPE", SearchParam_Types.type_Num1Field, 3, SearchParam_SortByTypes.sortByNumField1)
-            Dim lStatusCancelID As Long = _typConnection.prmParameters.GetParamID("FUEL_TRANSACTION_STATUS", SearchParam_Types.type_Num1Field, -1, SearchParam_SortByTypes.sortByNumField1)
-            Dim lStatusReconciledID As Long = _typConnection.prmParameters.GetParamID("FUEL_TRANSACTION_STATUS", SearchParam_Types.type_Num1Field, 2, SearchParam_SortByTypes.sortByNumField1)
+            Dim lodoTypeID As Long = _typConnection.prmParameters.GetParamID("ODOMETER_READ_TYPE", SearchParam_Types.type_Num1Field, 3, SearchParam_SortByTypes.NumField1)
+            Dim lStatusCancelID As Long = _typConnection.prmParameters.GetParamID("FUEL_TRANSACTION_STATUS", SearchParam_Types.type_Num1Field, -1, SearchParam_SortByTypes.NumField1)
+            Dim lStatusReconciledID As Long = _typConnection.prmParameters.GetParamID("FUEL_TRANSACTION_STATUS", SearchParam_Types.type_Num1Field, 2, SearchParam_SortByTypes.NumField1)
             If prgProgress IsNot Nothing Then
                 prgProgress.Value = 0
                 ' Every row written here passed all counted checks and was counted valid, so Value

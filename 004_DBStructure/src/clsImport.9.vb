@@ -312,7 +312,7 @@ Premature_Exit:
 			strSQL &= " LEFT JOIN [User] U ON U.ID = RL.UserID " & vbNewLine
 			' This condition drops rows where the Param join found nothing. The LEFT JOIN on Param
 			' therefore acts as an inner join, and only fleet-type locks remain.
-			strSQL &= " WHERE P.NumField1 = " & (EnumRecordLockType.Fleet) & vbNewLine
+			strSQL &= " WHERE P.NumField1 = " & (eRecordLockType.Fleet) & vbNewLine
 			Dim ds As DataSet = typConnection.dbcConnector.GetDataSet(strSQL)
 			Select Case typConnection.dbcConnector.DatasetIsEmpty(ds)
 

@@ -160,7 +160,7 @@ Partial Public Class clsImport
                     If (iAlteredCount > 0) Then
                         ' Tells the user how many fleet items had their ledger location changed,
                         ' and which ones.
-                        _typConnection.chlHandler.MLMsg_Handler("clsImport_9", , iAlteredCount, strUpdatedFleetItems)
+                        _typConnection.chlHandler.MLMsg_Handler("clsImport_9", MsgBoxStyle.Information, iAlteredCount, strUpdatedFleetItems)
                     End If
                     ' ----------------------------------------
 

@@ -31,7 +31,7 @@ Partial Public Class clsImport
 
                             'Clean Pricing should occur where Column Type is linked to Pricing
                         ElseIf typFieldMap.ColumnType IsNot Nothing Then
-                            If typFieldMap.Pricing Is Nothing OrElse typFieldMap.Pricing.PricingTableType = enumPricingTableType.eNone Then
+                            If typFieldMap.Pricing Is Nothing OrElse typFieldMap.Pricing.PricingTableType = enumPricingTableType.None Then
                                 bParseIt = True
                             End If
                         End If
@@ -88,7 +88,7 @@ Partial Public Class clsImport
                                     ' A required date that fails to parse is reported only when
                                     ' the column feeds a pricing code or has no pricing table.
                                     ' Other pricing-linked date columns fail silently.
-                                    If typValidationVars.bColumnUsedInPricingCode OrElse typFieldMap.Pricing Is Nothing OrElse typFieldMap.Pricing.PricingTableType = enumPricingTableType.eNone Then
+                                    If typValidationVars.bColumnUsedInPricingCode OrElse typFieldMap.Pricing Is Nothing OrElse typFieldMap.Pricing.PricingTableType = enumPricingTableType.None Then
                                         bProcessAnyway = True
                                     End If
                                     If bProcessAnyway Then
@@ -226,7 +226,7 @@ Partial Public Class clsImport
                                     ' The raw cell value is looked up as a parameter to get a
                                     ' column type number. Val yields 0 when the result is not
                                     ' numeric.
-                                    Dim lColID As Long = Val(clsParamVar.GetValue(_typConnection, "IMPORT_MAP_SAPPHIRE_FILTER", ReturnTypes.eStringValue, sFieldValue, ReturnTypes.eLongValue, False, False).ToString)
+                                    Dim lColID As Long = Val(clsParamVar.GetValue(_typConnection, "IMPORT_MAP_SAPPHIRE_FILTER", ReturnTypes.Code, sFieldValue, ReturnTypes.NumField1, False, False).ToString)
                                     Dim typFieldSpecialFilterValueTemplateMap = (From x In _TemplateMaps Where x.ColumnType.Type = CType(lColID, enumImportTemplateColumnType)).FirstOrDefault
 
                                     If typFieldSpecialFilterValueTemplateMap Is Nothing Then

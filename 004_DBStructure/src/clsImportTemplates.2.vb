@@ -131,7 +131,7 @@ Partial Public Class clsImport
             End If
             Dim bUsePdaWarehousingShortDesc As Boolean = False
             ' The setting is read as a number through Val, so a non-numeric value becomes 0.
-            Dim sShortDescPDA As Double = Val(New clsDefaultValueVar(_typConnection, "PDA_WAREHOUSING").GetValue("USE_SHORT_DESCRIPTION", ReturnTypes.enumNumber))
+            Dim sShortDescPDA As Double = Val(New clsDefaultValueVar(_typConnection, "PDA_WAREHOUSING").GetValue("USE_SHORT_DESCRIPTION", ReturnTypes.NumField1))
             If sShortDescPDA = clsYesNoVar.Yes(_typConnection) Then
                 bUsePdaWarehousingShortDesc = True
             End If
@@ -366,7 +366,7 @@ Partial Public Class clsImport
             bSomethingAdded = False
             ' A lookup result of 0 is taken as "code not present". Any other value counts as
             ' already present, and the function returns True with bSomethingAdded False.
-            If Val(clsParamVar.GetValue(_typConnection, sParamName, ReturnTypes.enumNumber, sCodeToAdd).ToString) = 0 Then
+            If Val(clsParamVar.GetValue(_typConnection, sParamName, ReturnTypes.Code, sCodeToAdd).ToString) = 0 Then
                 'Add the param entry
                 Dim strSql As String = ""
                 strSql = " INSERT INTO [Param] " & vbNewLine

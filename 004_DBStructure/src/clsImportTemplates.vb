@@ -227,7 +227,7 @@ GP_EXIT:
 
             ' Read from the newly chosen row before any update. TextField15 holds the
             ' IMPORT_TEMPLATE_ORDER text used below to find the matching order row.
-            Dim sOrderParam As String = GetValue(_typConnection, "IMPORT_TEMPLATE_FIELDS", ReturnTypes.ID, lNewID, ReturnTypes.TextField15)
+            Dim sOrderParam As String = GetValue(_typConnection, "IMPORT_TEMPLATE_FIELDS", ReturnTypes.ID, lNewID, ReturnTypes.Description)
 
             If lNewID > 0 And Not (lNewID = lCurrentValue) Then
                 Dim sSQL As String = ""
@@ -523,7 +523,7 @@ GP_EXIT:
             Dim sSQL As String = ""
             ' An existing mapping is matched by Code equal to the incoming value within this
             ' parameter.
-            Dim lExistingID As Long = Val(_typConnection.prmParameters.GetParamID(ToParamName, SearchParam_Types.Code, IncomingValue))
+            Dim lExistingID As Long = Val(_typConnection.prmParameters.GetParamID(ToParamName, SearchParam_Types.Code_EqualTo, IncomingValue))
             If lExistingID > 0 Then
                 ' An update changes only the target ID and audit columns. With bUpdateIfExists
                 ' False, the row is left alone and False is returned.

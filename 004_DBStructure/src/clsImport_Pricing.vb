@@ -242,7 +242,7 @@ Partial Public Class clsImport
             ' With Flag1 set on the pricing code, the imported end date moves one day later.
             ' Otherwise the imported end date is discarded, and the record runs 100 years from its
             ' effective date.
-            If clsParamVar.GetFlag(_typConnection, "PRICING_CODE", ReturnTypes.ID, typPP.typPricingHeader.PricingCodeID, ReturnTypes.Flag1) Then
+            If clsParamVar.GetFlag(_typConnection, "PRICING_CODE", ReturnTypes.ID, typPP.typPricingHeader.PricingCodeID, ReturnTypes.FlagField1) Then
                 'if Productbundle or BundleValidation applying then add 1 day to ensure that pricing setup less one day
                 typPP.typEffDate.EndDate = typPP.typEffDate.EndDate.AddDays(1)
             Else

@@ -16,7 +16,7 @@ Public Class clsIntervalVar
         End Try
     End Sub
 
-    Public Shared Function GetValue(ByVal eType As EnumIntervalType, ByVal typConnection As IConnectionVars, Optional ByVal eField As ReturnTypes = ReturnTypes.Name) As String
+    Public Shared Function GetValue(ByVal eType As EnumIntervalType, ByVal typConnection As IConnectionVars, Optional ByVal eField As ReturnTypes = ReturnTypes.Description) As String
         Dim strResult As String = ""
         Try
             If _dtvView Is Nothing Then LoadData(typConnection)

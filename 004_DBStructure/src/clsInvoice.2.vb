@@ -68,7 +68,7 @@ Partial Public Class clsInvoice
             ' Cached in a shared field for every later call; zero means it has not been looked up
             ' yet.
             If _lStatusEnteredID = 0 Then _lStatusEnteredID = typConnection.prmParameters.GetParamID("INVOICE_STATUS", _
-                SearchParam_Types.eNumField1, 0, SearchParam_SortByTypes.eOrderBy)
+                SearchParam_Types.NumField1, 0, SearchParam_SortByTypes.eOrderBy)
 
             If bInTransaction = False Then typConnection.dbcConnector.BeginTransaction()
 
@@ -127,7 +127,7 @@ Partial Public Class clsInvoice
                         If oDefaultValues Is Nothing Then
                             oDefaultValues = New clsDefaultValueVar(typConnection, "SERVICE_CHARGES")
 
-                            If CLng(Val(oDefaultValues.GetValue("CALCULATE_FUEL_LEVY", EnumReturnValue.eValue))) = CDbl(clsYesNoVar.GetValue(typConnection, YesNoType.eYes, ReturnTypes.eNumField1)) Then
+                            If CLng(Val(oDefaultValues.GetValue("CALCULATE_FUEL_LEVY", EnumReturnValue.eValue))) = CDbl(clsYesNoVar.GetValue(typConnection, YesNoType.eYes, ReturnTypes.NumField1)) Then
                                 bFuelLevy = True
 
                                 _lFuelLevyTypeID = CLng((Val((oDefaultValues.GetValue("FUEL_LEVY_CHARGE", EnumReturnValue.eValue)))))
@@ -139,18 +139,18 @@ Partial Public Class clsInvoice
                                     Return False
                                 End If
 
-                                _sFuelLevyDesc = typConnection.prmParameters.GetParamID("SERVICE_CODE", SearchParam_Types.eID, _lFuelLevyTypeID, SearchParam_SortByTypes.eDescription)
+                                _sFuelLevyDesc = typConnection.prmParameters.GetParamID("SERVICE_CODE", SearchParam_Types.ID, _lFuelLevyTypeID, SearchParam_SortByTypes.Description)
 
 
                                 _lFuelLevyUOMID = CLng((Val((oDefaultValues.GetValue("FUEL_LEVY_UOM", EnumReturnValue.eValue)))))
-                                _sFuelLevyUOMCode = typConnection.prmParameters.GetParamID("UNIT_OF_MEASURE", SearchParam_Types.eID, _lFuelLevyUOMID, SearchParam_SortByTypes.eTextField1)
+                                _sFuelLevyUOMCode = typConnection.prmParameters.GetParamID("UNIT_OF_MEASURE", SearchParam_Types.ID, _lFuelLevyUOMID, SearchParam_SortByTypes.TextField1)
                                 _lDGStorageChargeID = CLng((Val((oDefaultValues.GetValue("DG_STORAGE_CODE", EnumReturnValue.eValue)))))
                                 _lNonDGStorageChargeID = CLng((Val((oDefaultValues.GetValue("NON_DG_STORAGE_CODE", EnumReturnValue.eValue)))))
                                 _lMinStorageChargeID = typConnection.prmParameters.GetParamID("SERVICE_CODE", SearchParam_Types.eTextField1, "MS", SearchParam_SortByTypes.eOrderBy)
 
                             End If
                             ' Read whether or not the fuel levy is enabled.
-                            _lTransportTypeID = CLng((Val(typConnection.prmParameters.GetParamID("SERVICE_CODE_TYPE", SearchParam_Types.eNumField1, 2, SearchParam_SortByTypes.eOrderBy))))
+                            _lTransportTypeID = CLng((Val(typConnection.prmParameters.GetParamID("SERVICE_CODE_TYPE", SearchParam_Types.NumField1, 2, SearchParam_SortByTypes.eOrderBy))))
                         End If
 
                         invoice = clsInvoiceHeader.GetFMS_InvoiceHeader(lFMS_InvoiceID, typConnection)
@@ -198,7 +198,7 @@ Partial Public Class clsInvoice
                         Dim bMinimumChargeApplied As Boolean = False
                         Dim lDebtorRecordType As Long
                         Dim strMinCharge As String = ""
-                        lDebtorRecordType = CLng((Val(typConnection.prmParameters.GetParamID("INVOICE_RECORD_TYPE", SearchParam_Types.eNumField1, 2, SearchParam_SortByTypes.eOrderBy))))
+                        lDebtorRecordType = CLng((Val(typConnection.prmParameters.GetParamID("INVOICE_RECORD_TYPE", SearchParam_Types.NumField1, 2, SearchParam_SortByTypes.eOrderBy))))
                         dDefaultTaxRate = clsTax.GetDefaultTaxRate(typConnection)
 
                         invoice = clsInvoiceHeader.GetFMS_InvoiceHeader(lFMS_InvoiceID, typConnection)
@@ -672,7 +672,7 @@ Partial Public Class clsInvoice
             dvDebtorRecType = typConnection.prmParameters.GetParamDataView("INVOICE_RECORD_TYPE", True, False)
             With dvDebtorRecType
                 ' The enum value joins the filter as its number.
-                strFilter = strFilter & " FlagField1 = " & enumYesNoType.No
+                strFilter = strFilter & " FlagField1 = " & YesNoType.No
                 If Not clsModulesInstalled.IsModuleInst(enumLANTAVIAModules.eWarehouse, typConnection, False) Then 'disable it if warehouse not there..
                     strFilter = strFilter & " AND NOT Numfield1 IN ( " & 4 & ", " & 5 & " ) "
                 End If
@@ -703,7 +703,7 @@ Partial Public Class clsInvoice
 
             dvDebtorRecType = typConnection.prmParameters.GetParamDataView("INVOICE_RECORD_TYPE", True, False)
             With dvDebtorRecType
-                strFilter = strFilter & " FlagField1 = " & enumYesNoType.No
+                strFilter = strFilter & " FlagField1 = " & YesNoType.No
                 If Not clsModulesInstalled.IsModuleInst(enumLANTAVIAModules.eWarehouse, typConnection, False) Then 'disable it if warehouse not there..
                     strFilter = strFilter & " AND NOT Numfield1 IN ( " & 4 & ", " & 5 & " ) "
                 End If

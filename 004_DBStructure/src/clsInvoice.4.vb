@@ -111,7 +111,7 @@ Partial Public Class clsInvoice
                 .Tax = objServiceCharge.Tax
                 .TaxID = Val(typConnection.prmParameters.GetParamID("TAX", SearchParam_Types.ExactMatch, "G", SearchParam_SortByTypes.ReferenceNo))
                 .UOMID = 0
-                ._ChargeTypeDesc = clsParamVar.GetValue(typConnection, "SERVICE_CODE", ReturnTypes.Descriptive, lAdminFeeTypeID, ReturnTypes.Key)
+                ._ChargeTypeDesc = clsParamVar.GetValue(typConnection, "SERVICE_CODE", ReturnTypes.ID, lAdminFeeTypeID, ReturnTypes.Description)
                 ._UOMCode = ""
             End With
             ' An empty charge number means the insert failed; bResult keeps its default of False.
@@ -260,7 +260,7 @@ Partial Public Class clsInvoice
             ' that is 0, it falls back to the PRICING_CODE parameter with reference FUEL. Once
             ' non-zero it is cached.
             If _lFuelLevyPricingCodeID = 0 Then
-                _lFuelLevyPricingCodeID = Val(clsParamVar.GetValue(typConnection, "SERVICE_CODE", ReturnTypes.Descriptive, _lFuelLevyTypeID, ReturnTypes.Numeric).ToString)
+                _lFuelLevyPricingCodeID = Val(clsParamVar.GetValue(typConnection, "SERVICE_CODE", ReturnTypes.ID, _lFuelLevyTypeID, ReturnTypes.ID).ToString)
             End If
             If _lFuelLevyPricingCodeID = 0 Then
                 _lFuelLevyPricingCodeID = Val(typConnection.prmParameters.GetParamID("PRICING_CODE", SearchParam_Types.ExactMatch, "FUEL", SearchParam_SortByTypes.ReferenceNo))

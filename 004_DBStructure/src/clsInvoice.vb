@@ -109,7 +109,7 @@ Partial Public Class clsInvoice
                         ' values across calls.
                         If defValues Is Nothing Then
                             defValues = New clsDefaultValueVar(typConnection, "SERVICE_CHARGES")
-                            If CLng(Val(defValues.GetValue("CALCULATE_FUEL_LEVY", enumReturnValue.eRet_ID))) = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.enYesNo) Then
+                            If CLng(Val(defValues.GetValue("CALCULATE_FUEL_LEVY", enumReturnValue.eRet_ID))) = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.ID) Then
                                 bIncludeFuelLevy = True
                                 ' set the fuel levy type 
                                 _lFuelLevyTypeID = Val(defValues.GetValue("FUEL_LEVY_CHARGE", enumReturnValue.eRet_ID))

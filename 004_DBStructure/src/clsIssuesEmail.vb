@@ -292,7 +292,7 @@ Public Class clsIssuesEmail
             ' The EMAIL_SETUP row is chosen by the ID that EMAILING_TYPE resolves to. In that row
             ' Description is the default sender, TextField1 is passed on as the mail server and
             ' TextField2 is the default receiver.
-            lngEMAIL_SETUP = clsParamVar.GetID(typConnection, "EMAILING_TYPE", 2, ReturnTypes.ReturnLong, False)
+            lngEMAIL_SETUP = clsParamVar.GetID(typConnection, "EMAILING_TYPE", 2, ReturnTypes.NumField1, False)
 
             Dim prmRet As cls_Param = typConnection.prmParameters.GetParamClass("EMAIL_SETUP", SearchParam_SortByTypes.SortByIDNum, lngEMAIL_SETUP)
 
@@ -420,7 +420,7 @@ Public Class clsIssuesEmail
 
             Dim lngEMAIL_SETUP As Long
             Dim CurrentUser As cls_User = clsUser.GetUser(typConnection.chlHandler.UserID, typConnection)
-            lngEMAIL_SETUP = clsParamVar.GetID(typConnection, "EMAILING_TYPE", 2, ReturnTypes.ReturnLong, False)
+            lngEMAIL_SETUP = clsParamVar.GetID(typConnection, "EMAILING_TYPE", 2, ReturnTypes.NumField1, False)
             sEmailSender_Default = typConnection.prmParameters.GetParamClass("EMAIL_SETUP", SearchParam_SortByTypes.SortByIDNum, lngEMAIL_SETUP).TextField1
 
             Dim sEmailSender As String = CurrentUser.Email
@@ -463,7 +463,7 @@ Public Class clsIssuesEmail
             Dim sEmailSender As String = ""
             Dim sEmailReceived_Default As String = ""
             Dim lngEMAIL_SETUP As Long
-            lngEMAIL_SETUP = clsParamVar.GetID(typConnection, "EMAILING_TYPE", 2, ReturnTypes.ReturnLong, False)
+            lngEMAIL_SETUP = clsParamVar.GetID(typConnection, "EMAILING_TYPE", 2, ReturnTypes.NumField1, False)
             sEmailReceived_Default = typConnection.prmParameters.GetParamClass("EMAIL_SETUP", SearchParam_SortByTypes.SortByIDNum, lngEMAIL_SETUP).TextField2
 
             sEmailSender = typUser.Email
@@ -489,7 +489,7 @@ Public Class clsIssuesEmail
             Dim sEmailSender_Default As String = ""
             Dim lngEMAIL_SETUP As Long
 
-            lngEMAIL_SETUP = clsParamVar.GetID(typConnection, "EMAILING_TYPE", 2, ReturnTypes.ReturnLong, False)
+            lngEMAIL_SETUP = clsParamVar.GetID(typConnection, "EMAILING_TYPE", 2, ReturnTypes.NumField1, False)
             sEmailSender_Default = typConnection.prmParameters.GetParamClass("EMAIL_SETUP", SearchParam_SortByTypes.SortByIDNum, lngEMAIL_SETUP).Description
 
             Dim CurrentUser As String = typUser.Email

@@ -316,7 +316,7 @@ Public Class clsJobStatusChangeImportException
 
 			' Val gives 0 for a missing or non-numeric parameter value, and that 0 goes into the
 			' type filter unchanged.
-			lManifestLineImportExceptionTypeID = Val(clsParamVar.GetValue(typConnection, "CUSTOMER_ORDER_IMPORT_EXCEPTION_TYPE", LANTAVIA.Enums.ReturnTypes.Object, "RECEIVER_ADDRESS_EXCEPTION", LANTAVIA.Enums.ReturnTypes.String, False, False))
+			lManifestLineImportExceptionTypeID = Val(clsParamVar.GetValue(typConnection, "CUSTOMER_ORDER_IMPORT_EXCEPTION_TYPE", LANTAVIA.Enums.ReturnTypes.Code, "RECEIVER_ADDRESS_EXCEPTION", LANTAVIA.Enums.ReturnTypes.ID, False, False))
 			sSQL = "SELECT TOP 1 ID FROM CustomerOrderImportExceptions "
 			sSQL += " WHERE CustomerOrderID = " & lCustomerOrderID
 			sSQL += " AND CustomerOrderImportExceptionTypeID = " & lManifestLineImportExceptionTypeID

@@ -242,7 +242,7 @@ Public Class clsJournal
             ' GL_PeriodID.
             If _bOpenOnly Then
                 typGLPeriod = clsGL_Calendar.GetBasicDetails(typJournal.GL_PeriodID, typConnection)
-                If clsParamVar.GetEnum(typConnection, "GL_PERIOD_STATUS", typGLPeriod.PeriodStatusID, ReturnTypes.Code, False) = eGLPeriodStatus.Closed Then
+                If clsParamVar.GetEnum(typConnection, "GL_PERIOD_STATUS", typGLPeriod.PeriodStatusID, ReturnTypes.Code, False) = eGL_Period_Status.CLOSED Then
                     typConnection.chlHandler.MLMsg_Handler("GLPeriod_Generic_3", vbExclamation)
                     Exit Try
                 End If
@@ -307,7 +307,7 @@ Public Class clsJournal
                 ' The reverse journal's GL period gets the same closed-period rule.
                 If _bOpenOnly Then
                     typGLPeriod = clsGL_Calendar.GetBasicDetails(typReverseJournal.GL_PeriodID, typConnection)
-                    If clsParamVar.GetEnum(typConnection, "GL_PERIOD_STATUS", typGLPeriod.PeriodStatusID, ReturnTypes.Code, False) = eGLPeriodStatus.Closed Then
+                    If clsParamVar.GetEnum(typConnection, "GL_PERIOD_STATUS", typGLPeriod.PeriodStatusID, ReturnTypes.Code, False) = eGL_Period_Status.CLOSED Then
                         typConnection.chlHandler.MLMsg_Handler("GLPeriod_Generic_3", vbExclamation)
                         Exit Try
                     End If

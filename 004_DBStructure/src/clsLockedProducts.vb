@@ -208,7 +208,7 @@ Public Class clsLockedProducts
 
 			' A data error is reported but not returned on. Populate still runs on table 0,
 			' and any failure there lands in the Catch.
-			If typConnection.dbcConnector.DatasetIsEmpty(dstDataSet) = DBReturnCodes.DataError Then
+			If typConnection.dbcConnector.DatasetIsEmpty(dstDataSet) = TrueFalseErrorType.Error Then
 				typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
 			End If
 
@@ -229,14 +229,14 @@ Public Class clsLockedProducts
 			' A data error returns False, the same as no match, so callers cannot tell the two
 			' apart.
 			Select Case typConnection.dbcConnector.DatasetIsEmpty(dstDataSet)
-				Case DBReturnCodes.DataError
+				Case TrueFalseErrorType.Error
 					typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
 					Return False
 
-				Case DBReturnCodes.ExistingDataReturned
+				Case TrueFalseErrorType.False
 					Return True
 
-				Case DBReturnCodes.EmptyDataset
+				Case TrueFalseErrorType.True
 					Return False
 
 			End Select

@@ -15,7 +15,7 @@ Public Class clsMFGCostUpdateGroupVar
   End Sub
 
   Public Shared Function GetValue(eUpdateColumn As eMFGCostUpdateGroup, typConnection As IConnectionVars,
-  Optional eField As LANTAVIA.Enums.ReturnTypes = LANTAVIA.Enums.ReturnTypes.eDescrp) As String
+  Optional eField As LANTAVIA.Enums.ReturnTypes = LANTAVIA.Enums.ReturnTypes.Description) As String
     Dim strVal As String = ""
   
     Try

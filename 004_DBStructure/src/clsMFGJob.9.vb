@@ -95,7 +95,7 @@ Partial Public Class clsMFGJob
          ' Email goes out only when a limit was breached and a recipient group is configured. The
          ' log entry above is written either way.
          If sMsg <> "" And sEmailGroup <> "" Then
-            lEmailAdd = Val(_typConnection.prmParameters.GetParamID("EMAILING_TYPE", SearchParam_Types.Code, EmailingType.Outsource, SearchParam_SortByTypes.Code))
+            lEmailAdd = Val(_typConnection.prmParameters.GetParamID("EMAILING_TYPE", SearchParam_Types.Code_EqualTo, eEmailingType.Outsource, SearchParam_SortByTypes.Code))
 
             Dim typP As cls_Param = _typConnection.prmParameters.GetParamClass("EMAIL_SETUP", SearchParam_SortByTypes.ID, lEmailAdd)
             sSubject = typP.Description
@@ -140,7 +140,7 @@ Partial Public Class clsMFGJob
 
             Dim typParamVar As New clsDefaultValueVar(typConnection, "ROUTING_DETAILS")
             ' True when the client's ROUTING_TIME default is the parameter whose NumField1 is 1.
-            bBatchMin = (Val(typParamVar.GetValue("ROUTING_TIME", EnumReturnValue.ID)) = clsParamVar.GetValue(typConnection, "ROUTING_TIME", "NumField1 = " & 1, ReturnTypes.ParamID))
+            bBatchMin = (Val(typParamVar.GetValue("ROUTING_TIME", EnumReturnValue.ID)) = clsParamVar.GetValue(typConnection, "ROUTING_TIME", "NumField1 = " & 1, ReturnTypes.ID))
 
             'If PARAM.Code is minute (BatchMinHoursOption=true) then do not devide by 60 (hours wanted) If PARAM.Code is hour (BatchMinHoursOption=false) then devide minutes by 60 and get hours wanted
             If Not bBatchMin Then

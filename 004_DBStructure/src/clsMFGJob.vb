@@ -51,7 +51,7 @@ Partial Public Class clsMFGJob
             Try
                 ' This only applies when the MFG_JOB RUN_NO_BY_PRODUCT setting equals the Yes
                 ' value. Any failure in this block is swallowed and leaves RunNumber as supplied.
-                If CLng(Val(clsRunNo.GetValue("RUN_NO_BY_PRODUCT", EnumReturnValue.Value))) = clsYesNoVar.GetValue(typConnection, YesNoType.YES, ReturnTypes.Value) Then
+                If CLng(Val(clsRunNo.GetValue("RUN_NO_BY_PRODUCT", EnumReturnValue.Value))) = clsYesNoVar.GetValue(typConnection, YesNoType.YES, ReturnTypes.ID) Then
                     If iLevel <= 0 Then
                         sSQL = GetSQL_LargestRunNo(typMFG_Job.ProductID, typMFG_Job.RunNumber)
                         dtsGeneric = typConnection.dbcConnector.GetDataSet(sSQL)
@@ -211,7 +211,7 @@ Partial Public Class clsMFGJob
             If iLevel <= 0 Then
                 Dim bUseRootOffsetDays As Boolean
                 Dim clsWorkCentre As clsDefaultValueVar = New clsDefaultValueVar(typConnection, "WORK_CENTRE")
-                If clsWorkCentre.GetValue_DefaultValue("USE_OFFSET_DAYS") = clsYesNoVar.GetValue(typConnection, YesNoType.YES, ReturnTypes.Value) Then
+                If clsWorkCentre.GetValue_DefaultValue("USE_OFFSET_DAYS") = clsYesNoVar.GetValue(typConnection, YesNoType.YES, ReturnTypes.ID) Then
                     bUseRootOffsetDays = True
                 End If
                 clsCommonFunctions.DebugWriteline("clsMFGJob(904) BOM " & typMFG_Job.BOMDetails.Processes.Count() & " proc:" & typMFG_Job.Processes.Count())

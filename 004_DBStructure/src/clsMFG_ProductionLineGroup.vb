@@ -24,9 +24,9 @@ Public Class clsMFG_ProductionLineGroup
             ' other result leaves the list empty.
             teTEST = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
             Select Case teTEST
-                Case TFE_Boolean.Err
+                Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
-                Case TFE_Boolean.False
+                Case TrueFalseErrorType.False
                     For Each dtrRow As DataRow In dtsDataset.Tables(0).Rows
                         Dim typProductionLineGroup As New cls_MFG_ProductionLineGroup
                         typProductionLineGroup.ID = dtrRow("ID")

@@ -13,7 +13,7 @@ Public Class clsMail
             If typConnection Is Nothing Then Exit Sub
             ' Each stored value replaces the constructor's value only when it is non-empty or
             ' positive, so constructor arguments act as fallbacks.
-            Dim typParamsVar As LANTAVIA.Entities.cls_Param = clsParamVar.GetClass(typConnection, "EMAIL_SETUP", LANTAVIA.Enums.ReturnTypes.PARAM_NUM_LN_6, 1, False)
+            Dim typParamsVar As LANTAVIA.Entities.cls_Param = clsParamVar.GetClass(typConnection, "EMAIL_SETUP", LANTAVIA.Enums.ReturnTypes.NumField6, 1, False)
             If typParamsVar IsNot Nothing Then
                 If typParamsVar.TextField1 <> "" Then
                     MyBase.SMTPServer = typParamsVar.TextField1

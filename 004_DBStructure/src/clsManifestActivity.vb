@@ -69,7 +69,7 @@ Public Class clsManifestActivity
             ' transaction.
             If bResult = False Then
                 typConnection.dbcConnector.RollbackTransaction()
-                typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, exception:=typConnection.dbcConnector.GetErrorException, emErrorMessage:=MsgBoxStyle.Critical)
+                typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, exception:=typConnection.dbcConnector.GetErrorException, eMsgBoxStyle:=MsgBoxStyle.Critical)
             End If
 
             SaveManifestActivity = bResult
@@ -90,7 +90,7 @@ Public Class clsManifestActivity
         Try
             GetManifestLineFromManifestActivity.ManifestID = typManifestActivity._ManifestID
             GetManifestLineFromManifestActivity.LineStatusID = 0
-            GetManifestLineFromManifestActivity.ManifestType = LANTAVIA.Enums.ManifestTypes.ManifestActivity
+            GetManifestLineFromManifestActivity.ManifestType = e_ManifestType.ManifestActivity
             GetManifestLineFromManifestActivity.OrderPosition = typManifestActivity._OrderPosition
             GetManifestLineFromManifestActivity.ManifestActivityID = typManifestActivity.ID
 
@@ -141,7 +141,7 @@ Public Class clsManifestActivity
             Dim emDatasetIsEmpy As LANTAVIA.Enums.TrueFalseErrorType = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
 
             If emDatasetIsEmpy = LANTAVIA.Enums.TrueFalseErrorType.Error_Occured Then
-                typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, exception:=typConnection.dbcConnector.GetErrorException, emErrorMessage:=MsgBoxStyle.Critical)
+                typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, exception:=typConnection.dbcConnector.GetErrorException, eMsgBoxStyle:=MsgBoxStyle.Critical)
                 Exit Function
             End If
 
@@ -190,7 +190,7 @@ Public Class clsManifestActivity
                 If UpdateTMS_ManifestActivity Then UpdateTMS_ManifestActivity = typConnection.dbcConnector.CommitTransaction()
                 If UpdateTMS_ManifestActivity = False Then
                     typConnection.dbcConnector.RollbackTransaction()
-                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, exception:=typConnection.dbcConnector.GetErrorException, emErrorMessage:=MsgBoxStyle.Critical)
+                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, exception:=typConnection.dbcConnector.GetErrorException, eMsgBoxStyle:=MsgBoxStyle.Critical)
                 End If
             End If
 
@@ -220,7 +220,7 @@ Public Class clsManifestActivity
                 If InsertTMS_ManifestActivity Then InsertTMS_ManifestActivity = typConnection.dbcConnector.CommitTransaction()
                 If InsertTMS_ManifestActivity = False Then
                     typConnection.dbcConnector.RollbackTransaction()
-                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, exception:=typConnection.dbcConnector.GetErrorException, emErrorMessage:=MsgBoxStyle.Critical)
+                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, exception:=typConnection.dbcConnector.GetErrorException, eMsgBoxStyle:=MsgBoxStyle.Critical)
                 End If
             End If
 

@@ -526,7 +526,7 @@ Implements iGetDetails
 
             sSQL = "UPDATE TMS_ManualTripPlan"
             ' The enum is mapped to the status row's ID in the database.
-            sSQL &= " SET StatusID = " & clsTripPlanStatusVar.GetValue(eNewStatus, typConnection, ReturnTypes.iID)
+            sSQL &= " SET StatusID = " & clsTripPlanStatusVar.GetValue(eNewStatus, typConnection, ReturnTypes.ID)
             sSQL &= " WHERE ID = " & lTripPlanID
             sSQL &= " AND StatusID = " & lExistStatusID
 
@@ -568,8 +568,8 @@ Implements iGetDetails
             sSQL &= " ) ) "
             ' Only plans in New or Approved status block a driver, and plans in any other status
             ' are ignored.
-            sSQL &= " AND StatusID IN (" & clsTripPlanStatusVar.GetValue(eTripPlanStatus.New, typConnection, ReturnTypes.iID)
-            sSQL &= ", " & clsTripPlanStatusVar.GetValue(eTripPlanStatus.Approved, typConnection, ReturnTypes.iID)
+            sSQL &= " AND StatusID IN (" & clsTripPlanStatusVar.GetValue(eTripPlanStatus.New, typConnection, ReturnTypes.ID)
+            sSQL &= ", " & clsTripPlanStatusVar.GetValue(eTripPlanStatus.Approved, typConnection, ReturnTypes.ID)
             sSQL &= " )"
 
             Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
@@ -689,11 +689,11 @@ Implements iGetDetails
             Dim sSQL As String = ""
             ' Activity IDs are resolved in two steps: the activity type code gives a parameter ID,
             ' which selects the activity parameter whose ID is matched against ActivityID.
-            Dim iPickupActivityID As Long = clsParamVar.GetID(typConnection, "TRIP_PLAN_ACTIVITY_TYPE", TripPlanActivityTypeVar.Pickup, ReturnTypes.iCode, False)
-            Dim iDeliveryActivityID As Long = clsParamVar.GetID(typConnection, "TRIP_PLAN_ACTIVITY_TYPE", TripPlanActivityTypeVar.Delivery, ReturnTypes.iCode, False)
+            Dim iPickupActivityID As Long = clsParamVar.GetID(typConnection, "TRIP_PLAN_ACTIVITY_TYPE", TripPlanActivityTypeVar.Pickup, ReturnTypes.Code, False)
+            Dim iDeliveryActivityID As Long = clsParamVar.GetID(typConnection, "TRIP_PLAN_ACTIVITY_TYPE", TripPlanActivityTypeVar.Delivery, ReturnTypes.Code, False)
 
-            Dim typPickupActivity As cls_Param = clsParamVar.GetClass(typConnection, "TRIP_PLAN_ACTIVITY", ReturnTypes.iCode, iPickupActivityID, False)
-            Dim typDeliveryActivity As cls_Param = clsParamVar.GetClass(typConnection, "TRIP_PLAN_ACTIVITY", ReturnTypes.iCode, iDeliveryActivityID, False)
+            Dim typPickupActivity As cls_Param = clsParamVar.GetClass(typConnection, "TRIP_PLAN_ACTIVITY", ReturnTypes.Code, iPickupActivityID, False)
+            Dim typDeliveryActivity As cls_Param = clsParamVar.GetClass(typConnection, "TRIP_PLAN_ACTIVITY", ReturnTypes.Code, iDeliveryActivityID, False)
 
             'UPDATE CONSIGNMENT
             sSQL = " UPDATE TMS_Consignment "

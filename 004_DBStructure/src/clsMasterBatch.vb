@@ -213,7 +213,7 @@ Public Class clsMasterBatch
                 If bMBProductIsRawMaterial Then
                     Dim sUOM As String
                     Dim decPreviousQty As Decimal
-                    sUOM = typConnection.prmParameters.GetParamID("UNIT_OF_MEASURE", SearchParam_Types.ID, typVALLATRO_MasterBatch.UOMID, SearchParam_SortByTypes.CODE)
+                    sUOM = typConnection.prmParameters.GetParamID("UNIT_OF_MEASURE", SearchParam_Types.ID, typVALLATRO_MasterBatch.UOMID, SearchParam_SortByTypes.Code)
                     For iCBCount As Integer = 0 To lstCapacityBreaches.Count - 1
                         If sCapacityMessage <> "" Then sCapacityMessage &= vbCrLf
                         sCapacityMessage &= lstCapacityBreaches(iCBCount).ErrorMessage & vbCrLf
@@ -256,7 +256,7 @@ Public Class clsMasterBatch
                     lstNewBCQty.Clear()
                     For iCBCount As Integer = 0 To lstCapacityBreaches.Count - 1
 
-                        sUOM = typConnection.prmParameters.GetParamID("UNIT_OF_MEASURE", SearchParam_Types.ID, lstCapacityBreaches(iCBCount).ProductUOMID, SearchParam_SortByTypes.CODE)
+                        sUOM = typConnection.prmParameters.GetParamID("UNIT_OF_MEASURE", SearchParam_Types.ID, lstCapacityBreaches(iCBCount).ProductUOMID, SearchParam_SortByTypes.Code)
 
                         Dim typProduct As cls_Product
                         typProduct = clsProduct.GetProduct(typConnection, lstCapacityBreaches(iCBCount).ProductID, False, True)
@@ -616,9 +616,9 @@ Public Class clsMasterBatch
                 bCanChangeQTY = False
                 ' bProductIsRawMaterial is True when the group's FLAG_FIELD_2 or FLAG_FIELD_4
                 ' equals 1.
-                bProductIsRawMaterial = CDbl(clsParamVar.GetValue(typConnection, "PRODUCT_GROUP", ReturnTypes.ID, typBatchCard._ProductGroupID, ReturnTypes.FLAG_FIELD_2, False, False)) = 1
+                bProductIsRawMaterial = CDbl(clsParamVar.GetValue(typConnection, "PRODUCT_GROUP", ReturnTypes.ID, typBatchCard._ProductGroupID, ReturnTypes.FlagField2, False, False)) = 1
                 If bProductIsRawMaterial = False Then
-                    bProductIsRawMaterial = CDbl(clsParamVar.GetValue(typConnection, "PRODUCT_GROUP", ReturnTypes.ID, typBatchCard._ProductGroupID, ReturnTypes.FLAG_FIELD_4, False, False)) = 1
+                    bProductIsRawMaterial = CDbl(clsParamVar.GetValue(typConnection, "PRODUCT_GROUP", ReturnTypes.ID, typBatchCard._ProductGroupID, ReturnTypes.FlagField4, False, False)) = 1
                 End If
 
 
@@ -626,9 +626,9 @@ Public Class clsMasterBatch
                 ' other status: free for bProductIsRawMaterial groups, otherwise free only when no
                 ' stock has been issued to the card.
                 Select Case clsParamVar.GetEnum(typConnection, "BATCH_CARD_STATUS", typBatchCard.StatusID)
-                    Case EnumParamBatchCardStatus.IN_PROGRESS, EnumParamBatchCardStatus.COMPLETED
+                    Case eBatchCardStatus.InProgress, eBatchCardStatus.Completed
                         bCanChangeQTY = False
-                    Case EnumParamBatchCardStatus.FORECAST
+                    Case eBatchCardStatus.Forecast
                         bCanChangeQTY = True
                     Case Else
                         If bProductIsRawMaterial = True Then
@@ -827,7 +827,7 @@ Public Class clsMasterBatch
 
 
             'Check if there are any current child batchcards
-            Dim lCancelStatusID As Long = clsParamVar.GetID(typConnection, "BATCH_CARD_STATUS", EnumParamBatchCardStatus.CANCELLED)
+            Dim lCancelStatusID As Long = clsParamVar.GetID(typConnection, "BATCH_CARD_STATUS", eBatchCardStatus.Cancelled)
             ' Cancelled children are ignored. With none left there is nothing to regenerate, and
             ' True is returned.
             sSQL = clsBatchCard.GetSQL_VALLATRO_BatchCard(typConnection, "WHERE BC.ParentBatchCardID = " & typParentBatch.ID & " AND BC.StatusID <> " & lCancelStatusID)
@@ -1116,13 +1116,13 @@ Public Class clsMasterBatch
                 ' pending. Any other status gives extra when the caller collects extra IDs, and
                 ' scheduled otherwise.
                 If typBatchCard.StatusID = clsBatchCardStatusVar.GetValue(eBatchCardStatus.FORECAST, typConnection, ReturnTypes.ID) Then
-                    typNewMasterBatch.StatusID = clsParamVar.GetID(typConnection, "MASTER_BATCH_STATUS", EnumParamMasterBatchStatus.FORECAST)
+                    typNewMasterBatch.StatusID = clsParamVar.GetID(typConnection, "MASTER_BATCH_STATUS", eMasterBatchStatus.Forecast)
                 ElseIf typBatchCard.StatusID = clsBatchCardStatusVar.GetValue(eBatchCardStatus.PENDING, typConnection, ReturnTypes.ID) Then
-                    typNewMasterBatch.StatusID = clsParamVar.GetID(typConnection, "MASTER_BATCH_STATUS", EnumParamMasterBatchStatus.PENDING)
+                    typNewMasterBatch.StatusID = clsParamVar.GetID(typConnection, "MASTER_BATCH_STATUS", eMasterBatchStatus.PENDING)
                 ElseIf lstExtraMasterBatchIDs IsNot Nothing Then
-                    typNewMasterBatch.StatusID = clsParamVar.GetID(typConnection, "MASTER_BATCH_STATUS", EnumParamMasterBatchStatus.EXTRA)
+                    typNewMasterBatch.StatusID = clsParamVar.GetID(typConnection, "MASTER_BATCH_STATUS", eMasterBatchStatus.EXTRA)
                 Else
-                    typNewMasterBatch.StatusID = clsParamVar.GetID(typConnection, "MASTER_BATCH_STATUS", EnumParamMasterBatchStatus.SCHEDULED)
+                    typNewMasterBatch.StatusID = clsParamVar.GetID(typConnection, "MASTER_BATCH_STATUS", eMasterBatchStatus.Scheduled)
                 End If
 
                 ' With an empty BatchLines array, SaveBatches inserts no batch cards for the new
@@ -2117,7 +2117,7 @@ Public Class clsMasterBatch
             End If
 
             ' Check lock on the master batch
-            If clsRecordLock.CheckLock(CLng(Val(typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", SearchParam_Types.CODE, EnumParams.FORM_MASTER_BATCH, SearchParam_SortByTypes.ID))), lMasterBatchID, False,
+            If clsRecordLock.CheckLock(CLng(Val(typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", SearchParam_Types.Code_EqualTo, EnumParams.FORM_MASTER_BATCH, SearchParam_SortByTypes.ID))), lMasterBatchID, False,
                                        typConnection, sLockedUser) <> TrueFalseErrorType.TrueFalse_FALSE Then
 
                 ' Reached for any CheckLock result other than not locked, including an error.
@@ -2239,7 +2239,7 @@ Public Class clsMasterBatch
             End If
 
             'If the Master Batch is already cancelled then show an error
-            If typMasterBatch.StatusID = clsParamVar.GetID(typConnection, "MASTER_BATCH_STATUS", EnumParamMasterBatchStatus.CANCELLED) Then
+            If typMasterBatch.StatusID = clsParamVar.GetID(typConnection, "MASTER_BATCH_STATUS", eMasterBatchStatus.Cancelled) Then
                 'Can not performed if already in Deleted state.
                 'If you require this functionality then please Reinstate the Master Batch back to a Forecast state prior to Cancellation.
                 typConnection.chlHandler.MLMsg_Handler("clsMasterBatch_4", MsgBoxStyle.Exclamation)
@@ -2253,7 +2253,7 @@ Public Class clsMasterBatch
 
 
             ' Check lock on the master batch
-            If clsRecordLock.CheckLock(CLng(Val(typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", SearchParam_Types.CODE, EnumParams.FORM_MASTER_BATCH, SearchParam_SortByTypes.ID))), lMasterBatchID, False,
+            If clsRecordLock.CheckLock(CLng(Val(typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", SearchParam_Types.Code_EqualTo, EnumParams.FORM_MASTER_BATCH, SearchParam_SortByTypes.ID))), lMasterBatchID, False,
                                        typConnection, sLockedUser) <> TrueFalseErrorType.TrueFalse_FALSE Then
 
                 typConnection.chlHandler.MLMsg_Handler("clsMasterBatch_3", MsgBoxStyle.Exclamation, sLockedUser)
@@ -2329,7 +2329,7 @@ Public Class clsMasterBatch
             Dim sSQL As String = ""
 
             'Only a Forecast Master Batch can be confirmed
-            If typMasterBatch.StatusID <> clsParamVar.GetID(typConnection, "MASTER_BATCH_STATUS", EnumParamMasterBatchStatus.FORECAST) Then
+            If typMasterBatch.StatusID <> clsParamVar.GetID(typConnection, "MASTER_BATCH_STATUS", eMasterBatchStatus.Forecast) Then
                 typConnection.chlHandler.MLMsg_Handler("clsMasterBatch_5", MsgBoxStyle.Exclamation)
                 Return False
             End If

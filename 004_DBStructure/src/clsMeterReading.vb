@@ -163,7 +163,7 @@ Public Class clsMeterReading
                             ' before the SQL is built, so a reading is stored against the item
                             ' it now sits under.
                             typMeterReading.ReferenceID = typConsignment.ID
-                            typMeterReading.ReferenceTypeID = clsParamVar.GetID(typConnection, "REFERENCE_TYPE", 1, ReturnTypes.eCode, False)
+                            typMeterReading.ReferenceTypeID = clsParamVar.GetID(typConnection, "REFERENCE_TYPE", 1, ReturnTypes.Code, False)
                             typMeterReading.ReferenceLineID = typItem.ID
                             ' The delete check comes before the ID check, so a flagged reading
                             ' is deleted even when it has an ID.
@@ -183,10 +183,10 @@ Public Class clsMeterReading
                     ' Readings held on the consignment line itself are saved only when the
                     ' consignment's PhysicalStatusID matches the CONSIGN_OPER_STATUS parameter
                     ' looked up by code -2.
-                    If typConsignment.PhysicalStatusID = clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", -2, ReturnTypes.eCode, False) Then
+                    If typConsignment.PhysicalStatusID = clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", -2, ReturnTypes.Code, False) Then
                         For Each typMeterReading As cls_MeterReading In typConsignmentLines.MeterReadings
                             typMeterReading.ReferenceID = typConsignment.ID
-                            typMeterReading.ReferenceTypeID = clsParamVar.GetID(typConnection, "REFERENCE_TYPE", 1, ReturnTypes.eCode, False)
+                            typMeterReading.ReferenceTypeID = clsParamVar.GetID(typConnection, "REFERENCE_TYPE", 1, ReturnTypes.Code, False)
                             typMeterReading.ReferenceLineID = typConsignmentLines.ID
                             If typMeterReading.ID > 0 Then
                                 Dim sSQL As String = GetSQL_Update_MeterReading(typMeterReading, typConnection)
@@ -216,7 +216,7 @@ Public Class clsMeterReading
                 For Each typConsignmentLines In typConsignment.ConsignmentLines
                     For Each typMeterReading As cls_MeterReading In typConsignmentLines.MeterReadings
                         typMeterReading.ReferenceID = typConsignment.ID
-                        typMeterReading.ReferenceTypeID = clsParamVar.GetID(typConnection, "REFERENCE_TYPE", 1, ReturnTypes.eCode, False)
+                        typMeterReading.ReferenceTypeID = clsParamVar.GetID(typConnection, "REFERENCE_TYPE", 1, ReturnTypes.Code, False)
                         If typMeterReading._IsDeleted Then
                             Dim sSQL As String = GetSQL_Delete_MeterReading(typMeterReading, typConnection)
                             blnIsValid = typConnection.dbcConnector.ExecSQL(sSQL)

@@ -22,7 +22,7 @@ Public Class clsMinSalesOrder
     Dim typWMS_MinSalesOrder = New cls_WMS_MinSalesOrder
     Try
       Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
-        Case DB_EXISTS
+        Case TrueFalseErrorType.False
           With dtsDataset.Tables(0).Rows(lRow)
             typWMS_MinSalesOrder.ID = .Item("ID")
             typWMS_MinSalesOrder.CustomerGroupID = .Item("CustomerGroupID")
@@ -41,8 +41,8 @@ Public Class clsMinSalesOrder
             ' from an ordinary edit.
             typWMS_MinSalesOrder._OrigActive = .Item("Active")
           End With
-        Case DB_EMPTY
-        Case DB_ERROR
+        Case TrueFalseErrorType.True
+        Case TrueFalseErrorType.Error
           typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
       End Select
     Catch ex As Exception
@@ -284,7 +284,7 @@ Public Class clsMinSalesOrder
       ' EffectiveTo is not matched by that period.
       sSQL += " WHERE MSO.EffectiveFrom < " & typConnection.dbcConnector.Date2SQL(dteOrderDate)
       sSQL += " AND   MSO.EffectiveTo > " & typConnection.dbcConnector.Date2SQL(dteOrderDate)
-      sSQL += " AND   MSO.Active = " & BooleanEnum.eTrue
+      sSQL += " AND   MSO.Active = " & YesNoType.Yes
       ' Global rules (no customer and no group) apply to every customer, alongside rules for
       ' this customer's group and for the customer itself.
       sSQL += " AND ( (MSO.CustomerID = 0 AND MSO.CustomerGroupID = 0) "
@@ -319,7 +319,7 @@ Public Class clsMinSalesOrder
         sSQL += " AND   CustomerID = " & .CustomerID
         sSQL += " AND   ProductGroupID = " & .ProductGroupID
         sSQL += " AND   ProductID = " & .ProductID
-        sSQL += " AND   Active = " & BooleanEnum.eTrue
+        sSQL += " AND   Active = " & YesNoType.Yes
         ' Selects the row whose EffectiveFrom is the latest strictly before (bPrevious) or the
         ' earliest strictly after the given one, among active rows with identical keys. The
         ' strict comparison keeps the given row out. When no such row exists, the subquery
@@ -335,7 +335,7 @@ Public Class clsMinSalesOrder
         sSQL += "   AND   CustomerID = " & .CustomerID
         sSQL += "   AND   ProductGroupID = " & .ProductGroupID
         sSQL += "   AND   ProductID = " & .ProductID
-        sSQL += "   AND   Active = " & BooleanEnum.eTrue
+        sSQL += "   AND   Active = " & YesNoType.Yes
         If bPrevious Then
           sSQL += " AND   EffectiveFrom < " & typConnection.dbcConnector.Date2SQL(.EffectiveFrom)
         Else
@@ -443,16 +443,16 @@ Public Class clsMinSalesOrder
       End If
       Dim dstTmp As DataSet = chlHandler.DatabaseObject.GetDataSet(sSQL)
       Select Case chlHandler.DatabaseObject.DatasetIsEmpty(dstTmp)
-        Case DB_ERROR
+        Case TrueFalseErrorType.Error
           chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, chlHandler.DatabaseObject.GetErrorException(), MsgBoxStyle.Critical)
           Return False
-        Case DB_EMPTY
+        Case TrueFalseErrorType.True
           Return False
-        Case DB_EXISTS
-          If dstTmp.Tables(DATASET_DEFAULT_TABLE).Rows.Count > 1 Then Return False
-          sCode = dstTmp.Tables(DATASET_DEFAULT_TABLE).Rows(0).Item("Code")
-          sDescription = dstTmp.Tables(DATASET_DEFAULT_TABLE).Rows(0).Item("Description")
-          lID = dstTmp.Tables(DATASET_DEFAULT_TABLE).Rows(0).Item("ID")
+        Case TrueFalseErrorType.False
+          If dstTmp.Tables(0).Rows.Count > 1 Then Return False
+          sCode = dstTmp.Tables(0).Rows(0).Item("Code")
+          sDescription = dstTmp.Tables(0).Rows(0).Item("Description")
+          lID = dstTmp.Tables(0).Rows(0).Item("ID")
           Return True
       End Select
     Catch ex As Exception
@@ -536,13 +536,13 @@ Public Class clsMinSalesOrder
           dTotalWeight += dWgtOrdered
         Next
         ' bWarningOnly forces warnings. Otherwise the order's operational status parameter
-        ' decides. NumField1 equal to BooleanEnum.eTrue makes a breach a warning the user can
+        ' decides. NumField1 equal to YesNoType.Yes makes a breach a warning the user can
         ' override; any other value blocks.
         If bWarningOnly Then
           typMinSOMsg.Warning = True
         Else
           lMinSOType = typConnection.prmParameters.GetParamClass("SALES_ORDER_PHYSICAL_STATUS", .OperationalStatusID).NumField1
-          typMinSOMsg.Warning = (lMinSOType = BooleanEnum.eTrue)
+          typMinSOMsg.Warning = (lMinSOType = YesNoType.Yes)
         End If
         typMinSOMsg.ShowMessage = bMessage
         typDebtor = clsDebtor.GetDebtor(.CustomerID, typConnection, False, False)
@@ -550,13 +550,13 @@ Public Class clsMinSalesOrder
       End With
       dstMinSO = typConnection.dbcConnector.GetDataSet(sMinSOSQL)
       Select Case typConnection.dbcConnector.DatasetIsEmpty(dstMinSO)
-        Case DB_ERROR
+        Case TrueFalseErrorType.Error
           typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
           Return False
         ' When no rule is effective, the order passes.
-        Case DB_EMPTY
+        Case TrueFalseErrorType.True
           Return True
-        Case DB_EXISTS
+        Case TrueFalseErrorType.False
       End Select
       For iRow = 0 To dstMinSO.Tables(0).Rows.Count - 1
         With dstMinSO.Tables(0).Rows(iRow)

@@ -272,7 +272,7 @@ Partial Public Class clsNewPricingCodeVariables
 
             With typConsignment
                 Select Case typTable.TableTypeEnum
-                    Case enumPricingTableType.Customer
+                    Case enumPricingTableType.Debtor
                         If blnOnAutoTextGrid Or blnOnCodeGrid Then
                             strRetValue = .Customer.DebtorNo
                         Else
@@ -290,7 +290,7 @@ Partial Public Class clsNewPricingCodeVariables
                         Else
                             strRetValue = ._ToDeliveryZoneCode
                         End If
-                    Case enumPricingTableType.TotalCubic
+                    Case enumPricingTableType.TotalCubicRange
                         ' The range parameter ID is found from the consignment total first, then
                         ' its code or description is read from TOTAL_CUBIC_RANGE.
                         Dim lTotalCubicParamID As Long = clsTransportPricingCommon.GetTotalCubicParamID(_typConnection, typConsignment.GetTotalCubic(-1), typConsignment.DebtorID)
@@ -299,7 +299,7 @@ Partial Public Class clsNewPricingCodeVariables
                         Else
                             strRetValue = clsParamVar.GetValue(_typConnection, "TOTAL_CUBIC_RANGE", ReturnTypes.ID, lTotalCubicParamID, ReturnTypes.Description, False, False)
                         End If
-                    Case enumPricingTableType.TotalItems
+                    Case enumPricingTableType.TotalItemRange
                         Dim lTotalItemsParamID As Long = clsTransportPricingCommon.GetTotalItemsParamID(_typConnection, typConsignment.GetTotalItems(), typConsignment.DebtorID, typConsignment.ChargeTypeID)
                         If blnOnAutoTextGrid Or blnOnCodeGrid Then
                             strRetValue = clsParamVar.GetValue(_typConnection, "TOTAL_ITEM_RANGE", ReturnTypes.ID, lTotalItemsParamID, ReturnTypes.Code, False, False)
@@ -342,7 +342,7 @@ Partial Public Class clsNewPricingCodeVariables
                         Else
                             strRetValue = ""
                         End If
-                    Case enumPricingTableType.Service, enumPricingTableType.Product, enumPricingTableType.FromArea, enumPricingTableType.ToArea, _
+                    Case enumPricingTableType.Service, enumPricingTableType.Product, enumPricingTableType.SenderArea, enumPricingTableType.ReceiverArea, _
                          enumPricingTableType.Commodity, enumPricingTableType.FreightType, enumPricingTableType.PalletType
                 End Select
             End With
@@ -380,7 +380,7 @@ Partial Public Class clsNewPricingCodeVariables
             ' filled; nothing is added here.
             For Each eTableType As enumPricingTableType In _dicAllTableValues.Keys.ToList
                 Select Case eTableType
-                    Case enumPricingTableType.Customer
+                    Case enumPricingTableType.Debtor
                         _dicAllTableValues(eTableType) = typConsignment.DebtorID
                         AssignParentTableValue(eTableType, typConsignment.Customer.ParentID)
                     Case enumPricingTableType.FromDeliveryZone
@@ -428,13 +428,13 @@ Partial Public Class clsNewPricingCodeVariables
                         End If
                     Case enumPricingTableType.TransportMode
                         _dicAllTableValues(eTableType) = typConsignment.TransportModeID
-                    Case enumPricingTableType.FromArea
+                    Case enumPricingTableType.SenderArea
                         If UsingReciprocalAreas Then
                             _dicAllTableValues(eTableType) = typConsignment.ReceiverAreaID
                         Else
                             _dicAllTableValues(eTableType) = typConsignment.SenderAreaID
                         End If
-                    Case enumPricingTableType.ToArea
+                    Case enumPricingTableType.ReceiverArea
                         If UsingReciprocalAreas Then
                             _dicAllTableValues(eTableType) = typConsignment.SenderAreaID
                         Else
@@ -452,7 +452,7 @@ Partial Public Class clsNewPricingCodeVariables
                         Else
                             _dicAllTableValues(eTableType) = typConsignment.DeliveryDepotID
                         End If
-                    Case enumPricingTableType.Subcontractor
+                    Case enumPricingTableType.TransportContractor
                         ' Subcontractor is only taken from the consignment when no positive value
                         ' is already held, so a value set before this call wins.
                         If _dicAllTableValues(eTableType) <= 0 Then
@@ -466,9 +466,9 @@ Partial Public Class clsNewPricingCodeVariables
                         _dicAllTableValues(eTableType) = typConsignment.FreightTypeID
                     Case enumPricingTableType.CustomGroup
                         _dicAllTableValues(eTableType) = typConsignment.Customer.CustomGroupID
-                    Case enumPricingTableType.TotalCubic
+                    Case enumPricingTableType.TotalCubicRange
                         _dicAllTableValues(eTableType) = clsTransportPricingCommon.GetTotalCubicParamID(_typConnection, typConsignment.GetTotalCubic(-1), typConsignment.DebtorID)
-                    Case enumPricingTableType.TotalItems
+                    Case enumPricingTableType.TotalItemRange
                         _dicAllTableValues(eTableType) = clsTransportPricingCommon.GetTotalItemsParamID(_typConnection, typConsignment.GetTotalItems(), typConsignment.DebtorID, typConsignment.ChargeTypeID)
                     Case enumPricingTableType.Priority
                         ' Priority and CarrierService are always searched as 0, whatever the
@@ -479,7 +479,7 @@ Partial Public Class clsNewPricingCodeVariables
                     Case enumPricingTableType.CarrierService
                         _dicAllTableValues(eTableType) = 0
                     Case enumPricingTableType.Service, enumPricingTableType.Product, enumPricingTableType.WeightRange, enumPricingTableType.QuantityRange, _
-                         enumPricingTableType.DistanceRange, enumPricingTableType.Vehicle, enumPricingTableType.Driver, enumPricingTableType.Route, _
+                         enumPricingTableType.DistanceRange, enumPricingTableType.VehicleType, enumPricingTableType.Driver, enumPricingTableType.Route, _
                          enumPricingTableType.ExternalServiceType, enumPricingTableType.ExtraChargeType, enumPricingTableType.TimeRange, _
                          enumPricingTableType.Container, enumPricingTableType.PackageType, enumPricingTableType.Warehouse, _
                          enumPricingTableType.StorageType, enumPricingTableType.CarrierInfoProvider, enumPricingTableType.PalletType

@@ -9,6 +9,7 @@ Imports Parameters
 
 Partial Public Class clsNewPricingCodeVariables
     Implements INewPricingCodeVariables
+    Implements IPricingCode
 
 #Region "Variables"
 
@@ -25,7 +26,7 @@ Partial Public Class clsNewPricingCodeVariables
             ' present as keys are updated; none are added.
             For Each table In _dicAllTableValues.Keys.ToList
 
-                If table = enumPricingTableType.PricingTable_ExtraCharge Then
+                If table = enumPricingTableType.ExtraCharge Then
 
                     ' An index past the last extra charge line writes zero instead of failing,
                     ' so callers may pass any index of 0 or more.
@@ -154,7 +155,7 @@ Partial Public Class clsNewPricingCodeVariables
             ' loaded.
             oldSettings = CType(SetPricingTableSearchSetting(1048576 + 2048 + 262144 + 4194304 + 8 + 32 + 512 + 131072), clsPricingEffectiveDate.EnumSearchSettings())
 
-            SetPricingTableSearchSetting(enumPricingTableType.PricingTable_ExtraCharge, 8 + 2048 + 1048576 + 4194304)
+            SetPricingTableSearchSetting(enumPricingTableType.ExtraCharge, 8 + 2048 + 1048576 + 4194304)
 
             ' The trucking flag is set only when the consignment's charge type pricing code is
             ' this code itself and its internal type is TubsCvrs_RM. Its negation is passed to
@@ -305,10 +306,10 @@ Partial Public Class clsNewPricingCodeVariables
                     Case enumPricingTableType.PricingTable_Destination
                         _dicAllTableValues(table) = typCustomerOrder.DestinationID
 
-                    Case enumPricingTableType.PricingTable_Principal
+                    Case enumPricingTableType.Principal
                         _dicAllTableValues(table) = typCustomerOrder.PrincipalID
 
-                    Case enumPricingTableType.PricingTable_ProductGroup
+                    Case enumPricingTableType.ProductGroup
                         ' With no order lines, or an index past the end, the previous value
                         ' for this table is kept rather than reset to zero.
                         ' ResetFeedbackCriteria still runs for it, because Exit Select only
@@ -319,18 +320,18 @@ Partial Public Class clsNewPricingCodeVariables
                     Case enumPricingTableType.PricingTable_ProductSpecific
                         _dicAllTableValues(table) = 0
 
-                    Case enumPricingTableType.PricingTable_Warehouse
+                    Case enumPricingTableType.Warehouse
                         _dicAllTableValues(table) = typCustomerOrder.WarehouseID
                         AssignParentTableValue(table, typCustomerOrder._ParentWarehouseID)
 
-                    Case enumPricingTableType.PricingTable_TotalCubic
+                    Case enumPricingTableType.TotalCubicRange
                         ' Total cubic is not stored directly. It is mapped to a parameter ID
                         ' for the principal's customer.
                         Dim dTotalCubic As Decimal = typCustomerOrder.GetTotalCubic
 
                         _dicAllTableValues(table) = clsTransportPricingCommon.GetTotalCubicParamID(_typConnection, dTotalCubic, typCustomerOrder.Principal.CustomerID)
 
-                    Case enumPricingTableType.PricingTable_TotalItems
+                    Case enumPricingTableType.TotalItemRange
                         Dim typCustOrder As New clsCustomerOrder
                         Dim lTotalItems As Integer = clsCustomerOrder.GetTotalItems(typCustomerOrder, _typConnection)
 
@@ -339,7 +340,7 @@ Partial Public Class clsNewPricingCodeVariables
                         _dicAllTableValues(table) = clsTransportPricingCommon.GetTotalItemsParamID(_typConnection, lTotalItems, typCustomerOrder.Principal.CustomerID,
                                                                          typCustomerOrder.ChargeTypeID)
 
-                    Case enumPricingTableType.PricingTable_ChargeType
+                    Case enumPricingTableType.ChargeType
                         _dicAllTableValues(table) = typCustomerOrder.ChargeTypeID
 
                     Case enumPricingTableType.PricingTable_ChargingMethod
@@ -352,8 +353,8 @@ Partial Public Class clsNewPricingCodeVariables
 
                     ' These tables are deliberately left holding whatever value they already
                     ' had.
-                    Case enumPricingTableType.PricingTable_DeliveryOrderType, enumPricingTableType.PricingTable_ExtraCharge,
-                         enumPricingTableType.PricingTable_LoadType, enumPricingTableType.PricingTable_CalculationOrder
+                    Case enumPricingTableType.PricingTable_DeliveryOrderType, enumPricingTableType.ExtraCharge,
+                         enumPricingTableType.LoadType, enumPricingTableType.PricingTable_CalculationOrder
 
                 End Select
 
@@ -407,7 +408,7 @@ Partial Public Class clsNewPricingCodeVariables
             ' the consignment overload, the earlier settings are not kept or restored here.
             SetPricingTableSearchSetting(CInt(0))
 
-            SetPricingTableSearchSetting(enumPricingTableType.PricingTable_ExtraCharge, 8 + 2048 + 1048576 + 4194304)
+            SetPricingTableSearchSetting(enumPricingTableType.ExtraCharge, 8 + 2048 + 1048576 + 4194304)
             ' The product-specific table accepts non-specific matches in this path.
             SetPricingTableSearchSetting(enumPricingTableType.PricingTable_ProductSpecific, EnumSearchSettings.AllowNonSpecific)
 
@@ -456,7 +457,7 @@ Partial Public Class clsNewPricingCodeVariables
 
             ' The flag is true only when the stored default equals the integer value of Yes.
             ' Any other value, or a missing one, gives False.
-            _bInvProductCodeDefault = _typSearchDefs.GetValue_DefaultValue("DEFAULT_SEARCH_PRODUCT_CODE") = clsYesNoVar.GetValue(_typConnection, YesNoType.Type_Yes, ReturnTypes.Type_Integer)
+            _bInvProductCodeDefault = _typSearchDefs.GetValue_DefaultValue("DEFAULT_SEARCH_PRODUCT_CODE") = clsYesNoVar.GetValue(_typConnection, YesNoType.Type_Yes, ReturnTypes.ID)
 
         Catch ex As Exception
             _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)

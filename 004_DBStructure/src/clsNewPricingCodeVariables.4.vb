@@ -439,9 +439,9 @@ Partial Public Class clsNewPricingCodeVariables
 
                         'Assign this ONLY to the parent tables
                         AssignParentTableValue(pricingTableType, 0)
-                    Case enumPricingTableType.TransportDepot_From
+                    Case enumPricingTableType.FromDepot
                         _dicAllTableValues(pricingTableType) = typManifest.FromDepotID
-                    Case enumPricingTableType.TransportDepot_To
+                    Case enumPricingTableType.ToDepot
                         _dicAllTableValues(pricingTableType) = typManifest.ToDepotID
                     Case enumPricingTableType.TransportDeliveryzone_To
                         _dicAllTableValues(pricingTableType) = 0
@@ -449,13 +449,13 @@ Partial Public Class clsNewPricingCodeVariables
                         _dicAllTableValues(pricingTableType) = 0
                     Case enumPricingTableType.SubcontractorTable
                         _dicAllTableValues(pricingTableType) = typManifest.SubcontractorID
-                    Case enumPricingTableType.DriverTable
+                    Case enumPricingTableType.Driver
                         _dicAllTableValues(pricingTableType) = typManifest.DriverID
                     Case enumPricingTableType.LoadType
                         _dicAllTableValues(pricingTableType) = typManifest.LoadTypeID
-                    Case enumPricingTableType.VehicleTypeTable
+                    Case enumPricingTableType.VehicleType
                         _dicAllTableValues(pricingTableType) = typManifest.VehicleTypeID
-                    Case enumPricingTableType.RouteCodeTable
+                    Case enumPricingTableType.RouteCode
                         _dicAllTableValues(pricingTableType) = typManifest.RouteCodeID
                     Case enumPricingTableType.Carrier
                         _dicAllTableValues(pricingTableType) = typManifest.CarrierID
@@ -507,7 +507,7 @@ Partial Public Class clsNewPricingCodeVariables
             'Get this from the DB, even though we will be using the shortcarted enum names in the code
             Dim clsPricingTableType As cls_Param = clsParamVar.GetClass(_typConnection,
                                                                     "PRICING_TABLE_TYPE_ENUM",
-                                                                    ReturnTypes.Enum_ReturnTypeEnumValue,
+                                                                    ReturnTypes.Code,
                                                                     enumPricingTableType, False)
             If clsPricingTableType Is Nothing OrElse clsPricingTableType.TextField5 = "" Then
                 ' Only super users see the missing-description error, and it is passed to the
@@ -534,11 +534,11 @@ Partial Public Class clsNewPricingCodeVariables
                 Select Case clsPricing.TableTypeEnum
                     ' Depot_To, Depot_From, DebtorTable and BestRoute are always excluded from
                     ' matching.
-                    Case enumPricingTableType.Depot_To
+                    Case enumPricingTableType.ToDepot
                         TableSearchSettings(clsPricing.PricingTableLineNumber - 1) = EnumSearchSettings.SearchSetting_CriteriaNotSet
-                    Case enumPricingTableType.Depot_From
+                    Case enumPricingTableType.FromDepot
                         TableSearchSettings(clsPricing.PricingTableLineNumber - 1) = EnumSearchSettings.SearchSetting_CriteriaNotSet
-                    Case enumPricingTableType.DebtorTable
+                    Case enumPricingTableType.Debtor
                         TableSearchSettings(clsPricing.PricingTableLineNumber - 1) = EnumSearchSettings.SearchSetting_CriteriaNotSet
                     Case enumPricingTableType.BestRoute
                         TableSearchSettings(clsPricing.PricingTableLineNumber - 1) = EnumSearchSettings.SearchSetting_CriteriaNotSet
@@ -580,11 +580,11 @@ Partial Public Class clsNewPricingCodeVariables
 
             For Each clsPricing As cls_PricingTable In CodeTablesList
                 Select Case clsPricing.TableTypeEnum
-                    Case enumPricingTableType.Depot_To
+                    Case enumPricingTableType.ToDepot
                         TableSearchSettings(clsPricing.PricingTableLineNumber - 1) = EnumSearchSettings.SearchSetting_CriteriaNotSet
-                    Case enumPricingTableType.Depot_From
+                    Case enumPricingTableType.FromDepot
                         TableSearchSettings(clsPricing.PricingTableLineNumber - 1) = EnumSearchSettings.SearchSetting_CriteriaNotSet
-                    Case enumPricingTableType.DebtorTable
+                    Case enumPricingTableType.Debtor
                         TableSearchSettings(clsPricing.PricingTableLineNumber - 1) = EnumSearchSettings.SearchSetting_CriteriaNotSet
                     Case enumPricingTableType.BestRoute
                         TableSearchSettings(clsPricing.PricingTableLineNumber - 1) = EnumSearchSettings.SearchSetting_CriteriaNotSet
@@ -659,7 +659,7 @@ Partial Public Class clsNewPricingCodeVariables
         Try
 
             'Only transport pricing assigns this value at the moment
-            If Not Contains(enumPricingTableType.TransportChargeZone) Then Exit Try
+            If Not Contains(enumPricingTableType.ChargeZone) Then Exit Try
 
             'check for reciprocal charge zone - important for transport pricing where there are 2 zones in 1
             Dim typChargeZone As New cls_ChargeZone

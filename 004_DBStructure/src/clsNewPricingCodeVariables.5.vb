@@ -21,7 +21,7 @@ Partial Public Class clsNewPricingCodeVariables
         Try
             ' Leaves ReciprocalDetailsSet as it was when either area table is absent, so callers
             ' must test the flag only right after a call that reached the check.
-            If Not (Contains(enumPricingTableType.FromAreaID) And Contains(enumPricingTableType.ToAreaID)) Then Exit Sub
+            If Not (Contains(enumPricingTableType.SenderArea) And Contains(enumPricingTableType.ReceiverArea)) Then Exit Sub
 
             If OriginalFromAreaID > 0 And OriginalToAreaID > 0 Then
                 ReciprocalDetailsSet = OriginalFromAreaID <> OriginalToAreaID
@@ -37,7 +37,7 @@ Partial Public Class clsNewPricingCodeVariables
     Private Sub GetReciprocalDepots()
         Try
             ' Same rule as the area check: both depots must be above zero and differ.
-            If Not (Contains(enumPricingTableType.FromDepotID) And Contains(enumPricingTableType.ToDepotID)) Then Exit Sub
+            If Not (Contains(enumPricingTableType.FromDepot) And Contains(enumPricingTableType.ToDepot)) Then Exit Sub
 
             If OriginalFromDepotID > 0 And OriginalToDepotID > 0 Then
                 ReciprocalDetailsSet = OriginalFromDepotID <> OriginalToDepotID
@@ -67,15 +67,15 @@ Partial Public Class clsNewPricingCodeVariables
             AssignToPricingSearch(typPricingSearch, enumPricingTableType.DeliveryZoneFrom)
             AssignToPricingSearch(typPricingSearch, enumPricingTableType.DeliveryZoneTo)
 
-            SetPricingTableID(enumPricingTableType.FromAreaID, OriginalFromAreaID)
-            SetPricingTableID(enumPricingTableType.ToAreaID, OriginalToAreaID)
-            AssignToPricingSearch(typPricingSearch, enumPricingTableType.FromAreaID)
-            AssignToPricingSearch(typPricingSearch, enumPricingTableType.ToAreaID)
+            SetPricingTableID(enumPricingTableType.SenderArea, OriginalFromAreaID)
+            SetPricingTableID(enumPricingTableType.ReceiverArea, OriginalToAreaID)
+            AssignToPricingSearch(typPricingSearch, enumPricingTableType.SenderArea)
+            AssignToPricingSearch(typPricingSearch, enumPricingTableType.ReceiverArea)
 
-            SetPricingTableID(enumPricingTableType.FromDepotID, OriginalFromDepotID)
-            SetPricingTableID(enumPricingTableType.ToDepotID, OriginalToDepotID)
-            AssignToPricingSearch(typPricingSearch, enumPricingTableType.FromDepotID)
-            AssignToPricingSearch(typPricingSearch, enumPricingTableType.ToDepotID)
+            SetPricingTableID(enumPricingTableType.FromDepot, OriginalFromDepotID)
+            SetPricingTableID(enumPricingTableType.ToDepot, OriginalToDepotID)
+            AssignToPricingSearch(typPricingSearch, enumPricingTableType.FromDepot)
+            AssignToPricingSearch(typPricingSearch, enumPricingTableType.ToDepot)
 
         Catch ex As Exception
             _typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
@@ -121,25 +121,25 @@ Partial Public Class clsNewPricingCodeVariables
                 End If
             End If
 
-            If Contains(enumPricingTableType.ToAreaID) And Contains(enumPricingTableType.FromAreaID) Then
+            If Contains(enumPricingTableType.ReceiverArea) And Contains(enumPricingTableType.SenderArea) Then
                 GetReciprocalAreas()
                 If ReciprocalDetailsSet Then
-                    SetPricingTableID(enumPricingTableType.FromAreaID, OriginalToAreaID)
-                    SetPricingTableID(enumPricingTableType.ToAreaID, OriginalFromAreaID)
-                    AssignToPricingSearch(typRecipSearch, enumPricingTableType.FromAreaID)
-                    AssignToPricingSearch(typRecipSearch, enumPricingTableType.ToAreaID)
+                    SetPricingTableID(enumPricingTableType.SenderArea, OriginalToAreaID)
+                    SetPricingTableID(enumPricingTableType.ReceiverArea, OriginalFromAreaID)
+                    AssignToPricingSearch(typRecipSearch, enumPricingTableType.SenderArea)
+                    AssignToPricingSearch(typRecipSearch, enumPricingTableType.ReceiverArea)
                     UsingReciprocalAreas = True
                     bRet = True
                 End If
             End If
 
-            If Contains(enumPricingTableType.FromDepotID) = True And Contains(enumPricingTableType.ToDepotID) = True And eRet <> TrueFalseErrorType.True Then
+            If Contains(enumPricingTableType.FromDepot) = True And Contains(enumPricingTableType.ToDepot) = True And eRet <> TrueFalseErrorType.True Then
                 GetReciprocalDepots()
                 If ReciprocalDetailsSet Then
-                    SetPricingTableID(enumPricingTableType.FromDepotID, OriginalToDepotID)
-                    SetPricingTableID(enumPricingTableType.ToDepotID, OriginalFromDepotID)
-                    AssignToPricingSearch(typRecipSearch, enumPricingTableType.FromDepotID)
-                    AssignToPricingSearch(typRecipSearch, enumPricingTableType.ToDepotID)
+                    SetPricingTableID(enumPricingTableType.FromDepot, OriginalToDepotID)
+                    SetPricingTableID(enumPricingTableType.ToDepot, OriginalFromDepotID)
+                    AssignToPricingSearch(typRecipSearch, enumPricingTableType.FromDepot)
+                    AssignToPricingSearch(typRecipSearch, enumPricingTableType.ToDepot)
                     UsingReciprocalDepots = True
                     bRet = True
                 End If
@@ -188,7 +188,7 @@ Partial Public Class clsNewPricingCodeVariables
                 ' Keys with no Case here keep whatever value they already held. Only their
                 ' feedback criteria are reset.
                 Select Case eKey
-                    Case enumPricingTableType.Customer
+                    Case enumPricingTableType.Debtor
                         _dicAllTableValues(eKey) = typSalesOrder.CustomerID
                         AssignParentTableValue(eKey, typSalesOrder.Customer.ParentID)
                     Case enumPricingTableType.DeliveryZoneFrom
@@ -199,18 +199,18 @@ Partial Public Class clsNewPricingCodeVariables
                         ' A reciprocal charge zone left on from an earlier search still wins here
                         ' unless InitReciprocal was called first.
                         _dicAllTableValues(eKey) = If(UsingReciprocalChargeZone, ReciprocalChargeZoneID, typSalesOrder.ChargeZoneID)
-                    Case enumPricingTableType.ToArea
+                    Case enumPricingTableType.ReceiverArea
                         'No ToArea?!?!?
                         _dicAllTableValues(eKey) = 0
                     Case enumPricingTableType.Destination
                         _dicAllTableValues(eKey) = typSalesOrder.DestinationID
                     Case enumPricingTableType.FromDepot
                         _dicAllTableValues(eKey) = 0 'No From Depot on Sales Order
-                    Case enumPricingTableType.ModeOfTransport
+                    Case enumPricingTableType.TransportMode
                         _dicAllTableValues(eKey) = typSalesOrder.TransportModeID
-                    Case enumPricingTableType.Subcontractor
+                    Case enumPricingTableType.TransportContractor
                         _dicAllTableValues(eKey) = typSalesOrder.SubcontractorID
-                    Case enumPricingTableType.SubcontractorZone
+                    Case enumPricingTableType.SubContractorZone
                         _dicAllTableValues(eKey) = typSalesOrder._SubcontractorZoneID
                     Case enumPricingTableType.DateOfOrderLine
                         _dicAllTableValues(eKey) = 0

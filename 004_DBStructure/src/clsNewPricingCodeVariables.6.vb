@@ -39,11 +39,11 @@ Partial Public Class clsNewPricingCodeVariables : Implements INewPricingCodeVari
             'Do different things depending on the table
             Select Case typTable.TableTypeEnum
                 Case enumPricingTableType._Action, enumPricingTableType._PriceGroupBuy, enumPricingTableType._PriceGroupSell,
-                    enumPricingTableType._PriceGroupTransportBuy, enumPricingTableType._ProductGroup, enumPricingTableType._BuyMarkup,
+                    enumPricingTableType._PriceGroupTransportBuy, enumPricingTableType.ProductGroup, enumPricingTableType._BuyMarkup,
                     enumPricingTableType._BuySell, enumPricingTableType._BuySellAccount, enumPricingTableType._SellMarkupAccount,
                     enumPricingTableType._SellMarkupBusinessType, enumPricingTableType._ServiceUOM, enumPricingTableType._SellMarkupBuy,
                     enumPricingTableType._BuyMarkupBuy, enumPricingTableType.ServiceLocationOccurance, enumPricingTableType._BuySellBuy,
-                    enumPricingTableType._BuySellAccountBuy, enumPricingTableType._VehicleType, enumPricingTableType._MetroBBP
+                    enumPricingTableType._BuySellAccountBuy, enumPricingTableType.VehicleType, enumPricingTableType._MetroBBP
 
                     ' Each text column is shown when its own flag or the extra-columns flag is
                     ' set.
@@ -71,7 +71,7 @@ Partial Public Class clsNewPricingCodeVariables : Implements INewPricingCodeVari
                         lstColumnList.Add(typColumnInfo)
                     End If
 
-                Case enumPricingTableType._Debtor, enumPricingTableType._Principal
+                Case enumPricingTableType.Debtor, enumPricingTableType.Principal
                     'Handle the columns for a specific/non-specific table
                     'Code 1 (ID)
                     typColumnInfo = New cls_TableSQLInfo
@@ -109,7 +109,7 @@ Partial Public Class clsNewPricingCodeVariables : Implements INewPricingCodeVari
                         lstColumnList.Add(typColumnInfo)
                     End If
 
-                Case enumPricingTableType._ProductType, enumPricingTableType._Servicelocation, enumPricingTableType._ContentGroup,
+                Case enumPricingTableType.ProductType, enumPricingTableType._Servicelocation, enumPricingTableType._ContentGroup,
                     enumPricingTableType._Supplier, enumPricingTableType._VehicleMakeModel, enumPricingTableType._TimesActive,
                     enumPricingTableType._VehicleClass
                     'Code 1
@@ -142,7 +142,7 @@ Partial Public Class clsNewPricingCodeVariables : Implements INewPricingCodeVari
                         lstColumnList.Add(typColumnInfo)
                     End If
 
-                Case enumPricingTableType._UnitOfMeasure
+                Case enumPricingTableType.UnitOfMeasure
                     'Code 1 (UOM ID)
                     typColumnInfo = New cls_TableSQLInfo
                     typColumnInfo.GeneralType = enumGeneralFieldType.NotSpecified
@@ -174,8 +174,8 @@ Partial Public Class clsNewPricingCodeVariables : Implements INewPricingCodeVari
                         lstColumnList.Add(typColumnInfo)
                     End If
 
-                Case enumPricingTableType._ChargeZone, enumPricingTableType._Frequency, enumPricingTableType._Client,
-                    enumPricingTableType._DateFromToActive, enumPricingTableType._DaysActive, enumPricingTableType._Warehouse
+                Case enumPricingTableType.ChargeZone, enumPricingTableType._Frequency, enumPricingTableType._Client,
+                    enumPricingTableType._DateFromToActive, enumPricingTableType._DaysActive, enumPricingTableType.Warehouse
                     'Code 1
                     typColumnInfo = New cls_TableSQLInfo
                     typColumnInfo.GeneralType = enumGeneralFieldType.NotSpecified
@@ -278,7 +278,7 @@ Partial Public Class clsNewPricingCodeVariables : Implements INewPricingCodeVari
                     End If
 
                 Case enumPricingTableType._MetroContainerHire, enumPricingTableType._ZoneToZoneTAT, enumPricingTableType._MetroBBPCapacity,
-                    enumPricingTableType._TransportCostMetro, enumPricingTableType._ChargeType, enumPricingTableType._TransportCostMetroTotalItems
+                    enumPricingTableType._TransportCostMetro, enumPricingTableType.ChargeType, enumPricingTableType._TransportCostMetroTotalItems
 
                     If blnDisplayTextColumn1 = True Or blnDisplayExtraTextColumns = True Then
                         typColumnInfo = New cls_TableSQLInfo
@@ -367,7 +367,7 @@ Partial Public Class clsNewPricingCodeVariables : Implements INewPricingCodeVari
         Dim strOccurenceSuffix As String = String.Empty
         Try
             ' _NotSpecified never gets a suffix.
-            If typTable.TableTypeEnum = enumPricingTableType._NotSpecified Then Return ""
+            If typTable.TableTypeEnum = enumPricingTableType.None Then Return ""
             'We need a way to determine whether to show the occurence suffix in caption (ie _1) as well as in the SQL for alias (in the case of _1 its 1) :)
 
             'First checks if we have more than 1 of the table (We do not want to put a number suffix next to one of a kind)
@@ -418,7 +418,7 @@ Partial Public Class clsNewPricingCodeVariables : Implements INewPricingCodeVari
             For Each key In _dicAllTableValues.Keys.ToList
                 Select Case key
                     'Set these values which will not change once the Stock Order is loaded 
-                    Case enumPricingTableType._Debtor
+                    Case enumPricingTableType.Debtor
                         ' Set from the order header, so it does not depend on which line is being
                         ' priced.
                         _dicAllTableValues(key) = typStockOrder._DebtorID
@@ -432,7 +432,7 @@ Partial Public Class clsNewPricingCodeVariables : Implements INewPricingCodeVari
                         _dicAllTableValues(key) = 0
 
                         'These values can change when the Stock Order changes
-                    Case enumPricingTableType._ChargeZone
+                    Case enumPricingTableType.ChargeZone
                         ' While the reciprocal flag is set, the reciprocal zone replaces the
                         ' order's own charge zone for this lookup.
                         If UsingReciprocalChargeZone Then
@@ -448,10 +448,10 @@ Partial Public Class clsNewPricingCodeVariables : Implements INewPricingCodeVari
                     Case enumPricingTableType._TimesActive
                         _dicAllTableValues(key) = 0
 
-                    Case enumPricingTableType._Principal
+                    Case enumPricingTableType.Principal
                         _dicAllTableValues(key) = typStockOrder.PrincipalID
 
-                    Case enumPricingTableType._ProductGroup
+                    Case enumPricingTableType.ProductGroup
                         ' With no lines, or an index past the last line, the previous value for
                         ' this key stays in place rather than being reset. Exit Select leaves only
                         ' the Select, so ResetFeedbackCriteria still runs for this key.
@@ -464,7 +464,7 @@ Partial Public Class clsNewPricingCodeVariables : Implements INewPricingCodeVari
                         If typStockOrder.StockOrderLines IsNot Nothing AndAlso lOrderLineIndex < typStockOrder.StockOrderLines.Count Then
                             _dicAllTableValues(key) = typStockOrder.StockOrderLines(lOrderLineIndex).ServiceUOMID
                         End If
-                    Case enumPricingTableType._Warehouse
+                    Case enumPricingTableType.Warehouse
                         _dicAllTableValues(key) = typStockOrder.WarehouseID
 
                         ' The parent warehouse ID is passed on for the same key, in addition to
@@ -484,7 +484,7 @@ Partial Public Class clsNewPricingCodeVariables : Implements INewPricingCodeVari
                         Dim lTotalItems As Integer = clsStockOrder.GetTotalItems(typStockOrder, _typConnection)
                         _dicAllTableValues(key) = clsTransportPricingCommon.GetTotalItemsParamID(_typConnection, lTotalItems, typStockOrder._DebtorID, typStockOrder.ChargeTypeID)
 
-                    Case enumPricingTableType._ChargeType
+                    Case enumPricingTableType.ChargeType
                         _dicAllTableValues(key) = typStockOrder.ChargeTypeID
                     Case enumPricingTableType.ServiceLocationOccurance
                         ' Uses the line's ServiceID, with the same out-of-range rule as the
@@ -493,7 +493,7 @@ Partial Public Class clsNewPricingCodeVariables : Implements INewPricingCodeVari
                         _dicAllTableValues(key) = typStockOrder.StockOrderLines(lOrderLineIndex).ServiceID
                     ' These types, and any type with no Case here, keep whatever value they
                     ' already hold.
-                    Case enumPricingTableType._Personnel, enumPricingTableType._SellMarkupBusinessType, enumPricingTableType._UnitOfMeasure, enumPricingTableType._MetroBBPTotalCBM
+                    Case enumPricingTableType._Personnel, enumPricingTableType._SellMarkupBusinessType, enumPricingTableType.UnitOfMeasure, enumPricingTableType._MetroBBPTotalCBM
 
                 End Select
                 'Reset the feedback criteria

@@ -41,12 +41,12 @@ Partial Public Class clsNewPricingCodeVariables
                         _dicAllTableValues(iPricingTableType) = typWMSPricingDetail.UnitOfMeasureID
                     Case enumPricingTableType.ChargeType
                         _dicAllTableValues(iPricingTableType) = typWMSPricingDetail.ChargeTypeID
-                    Case enumPricingTableType.TotalCubic
+                    Case enumPricingTableType.TotalCubicRange
                         ' Cubic and item totals are amounts, not IDs. They are turned into a param
                         ' ID through a lookup scoped to the customer, and for items also to the
                         ' charge type.
                         _dicAllTableValues(iPricingTableType) = clsTransportPricingCommon.GetTotalCubicParamID(_typConnection, typWMSPricingDetail.TotalCubic, typWMSPricingDetail.CustomerID)
-                    Case enumPricingTableType.TotalItems
+                    Case enumPricingTableType.TotalItemRange
                         _dicAllTableValues(iPricingTableType) = clsTransportPricingCommon.GetTotalItemsParamID(_typConnection, typWMSPricingDetail.TotalItems, typWMSPricingDetail.CustomerID, typWMSPricingDetail.ChargeTypeID)
                     Case enumPricingTableType.BinClass
                         _dicAllTableValues(iPricingTableType) = typWMSPricingDetail.BinClassID

@@ -213,7 +213,7 @@ Partial Public Class clsNewPricingCodeVariables
         Try
             ' _typConnection must be set first, because InitAllPricingTables, GetParamClass and
             ' their error handlers all go through it.
-            _typConnection = clsCommonFunctions.InitialiseConnectionVar(chlHandler, chlHandler.DatabaseObject, chlHandler.MultiLingualObject, prmParameter)
+            _typConnection = clsCommonFunctions.InitialiseConnectionVar(chlHandler, DirectCast(chlHandler.DatabaseObject, IDatabaseInterface), DirectCast(chlHandler.MultiLingualObject, Multilingual.IProcessor), prmParameter)
             InitAllPricingTables()
             ' If no code matches, GetParamClass returns a freshly constructed cls_Param, so
             ' LoadPricingCode receives that object's default ID.
@@ -228,7 +228,7 @@ Partial Public Class clsNewPricingCodeVariables
 
     Public Sub New(ByVal lPricingCodeID As Long, ByVal chlHandler As CentralHandlerLibrary.IHandler, ByVal prmParameter As ManageParameters.IManageParameters)
         Try
-            _typConnection = clsCommonFunctions.InitialiseConnectionVar(chlHandler, chlHandler.DatabaseObject, chlHandler.MultiLingualObject, prmParameter)
+            _typConnection = clsCommonFunctions.InitialiseConnectionVar(chlHandler, DirectCast(chlHandler.DatabaseObject, IDatabaseInterface), DirectCast(chlHandler.MultiLingualObject, Multilingual.IProcessor), prmParameter)
             InitAllPricingTables()
             LoadPricingCode(lPricingCodeID)
         Catch ex As Exception
@@ -252,7 +252,7 @@ Partial Public Class clsNewPricingCodeVariables
     ''' </summary>
     Public Sub New(ByVal eMainPricingType As enumPricingType, ByVal chlHandler As CentralHandlerLibrary.IHandler, ByVal prmParameter As ManageParameters.IManageParameters)
         Try
-            _typConnection = clsCommonFunctions.InitialiseConnectionVar(chlHandler, chlHandler.DatabaseObject, chlHandler.MultiLingualObject, prmParameter)
+            _typConnection = clsCommonFunctions.InitialiseConnectionVar(chlHandler, DirectCast(chlHandler.DatabaseObject, IDatabaseInterface), DirectCast(chlHandler.MultiLingualObject, Multilingual.IProcessor), prmParameter)
             InitAllPricingTables()
             _eMainPricingType = eMainPricingType
         Catch ex As Exception
@@ -266,7 +266,7 @@ Partial Public Class clsNewPricingCodeVariables
         Try
             Dim dtsDataSet As DataSet = Nothing
             Dim lInternalPricingCodeID As Long
-            lInternalPricingCodeID = clsParamVar.GetID(_typConnection, "INTERNAL_PRICING_CODE", CType(eMatchingInternalPricingCode, Integer), ReturnTypes.DefaultOrNone, False)
+            lInternalPricingCodeID = clsParamVar.GetID(_typConnection, "INTERNAL_PRICING_CODE", CType(eMatchingInternalPricingCode, Integer), ReturnTypes.NumField1, False)
             ' Zero or a negative ID counts as "no internal pricing code found". It leads to the
             ' warning branch and a blank cls_Param.
             If lInternalPricingCodeID > 0 Then

@@ -12,7 +12,7 @@ Partial Public Class clsNewPricingCodeVariables
 
 
     Public Function GetSQL_PricingCode(typPricingSearch As cls_PricingSearch,
-                                       eGridOptions As eGridContents) As String
+                                       eGridOptions As eGridContents) As String Implements INewPricingCodeVariables.GetSQL_PricingCode
 
         Dim sResult As String = String.Empty
 
@@ -402,7 +402,7 @@ Partial Public Class clsNewPricingCodeVariables
                           enumPricingTableType.PersonBasis,
                           enumPricingTableType.PO_Task_LIST,
                           enumPricingTableType.TaxCode,
-                          enumPricingTableType.PackagingType,
+                          enumPricingTableType.PackageType,
                           enumPricingTableType.ServiceLevel
                     sResult &= GetSQL_ParamJoin(typTable.TableParamClass.TextField2, sAlias, sMLAlias, sPHFieldName)
 
@@ -445,17 +445,17 @@ Partial Public Class clsNewPricingCodeVariables
                     sResult &= vbCrLf & vbTab & " LEFT JOIN [Debtor] " & sAlias & " ON " & sAlias & ".ID = " & sMLTemp & ".CustomerID "
                     sResult &= vbCrLf & vbTab & " LEFT JOIN [Debtor_ML] " & sMLAlias & " ON " & sMLAlias & ".DebtorID = " & sAlias & ".ID AND " & sMLAlias & ".LanguageID = " & lLanguageID
 
-                Case enumPricingTableType.TMS_Subcontractor
+                Case enumPricingTableType.TransportContractor
                     ' TMS_Subcontractor goes through the temporary alias to reach its Creditor
                     ' row. Code and description then come from Creditor.
                     sResult &= vbCrLf & vbTab & " LEFT JOIN [TMS_Subcontractor] " & sMLTemp & " ON " & sMLTemp & ".ID = " & sPHFieldName
                     sResult &= vbCrLf & vbTab & " LEFT JOIN [Creditor] " & sAlias & " ON " & sAlias & ".ID = " & sMLTemp & ".CreditorID "
                     sResult &= vbCrLf & vbTab & " LEFT JOIN [Creditor_ML] " & sMLAlias & " ON " & sMLAlias & ".CreditorID = " & sAlias & ".ID AND " & sMLAlias & ".LanguageID = " & lLanguageID
 
-                Case enumPricingTableType.TMS_Subcontractor_Zone
+                Case enumPricingTableType.SubContractorZone
                     sResult &= vbCrLf & vbTab & " LEFT JOIN [TMS_SubcontractorZone] " & sAlias & " ON " & sAlias & ".ID = " & sPHFieldName
 
-                Case enumPricingTableType.TMS_Driver
+                Case enumPricingTableType.Driver
                     sResult &= vbCrLf & vbTab & " LEFT JOIN [TMS_Driver] " & sAlias & " ON " & sAlias & ".ID = " & sPHFieldName
                     sResult &= vbCrLf & vbTab & " LEFT JOIN [TMS_Driver_ML] " & sMLAlias & " ON " & sMLAlias & ".DriverID = " & sAlias & ".ID  AND " & sMLAlias & ".LanguageID = " & lLanguageID
 
@@ -471,19 +471,19 @@ Partial Public Class clsNewPricingCodeVariables
                     sResult &= vbCrLf & vbTab & " LEFT JOIN [TMS_VehicleType] " & sAlias & " ON " & sAlias & ".ID = " & sPHFieldName
                     sResult &= vbCrLf & vbTab & " LEFT JOIN [TMS_VehicleType_ML] " & sMLAlias & " ON " & sMLAlias & ".VehicleTypeID = " & sAlias & ".ID AND " & sMLAlias & ".LanguageID = " & lLanguageID
 
-                Case enumPricingTableType.WMS_BINCLASS
+                Case enumPricingTableType.BinClass
                     sResult &= vbCrLf & vbTab & " LEFT JOIN [WMS_BinClass] " & sAlias & " ON " & sAlias & ".ID = " & sPHFieldName
 
 
                 Case enumPricingTableType.ProductStyle
                     sResult &= vbCrLf & vbTab & " LEFT JOIN [ProductStyle] " & sAlias & " ON " & sAlias & ".ID = " & sPHFieldName
-                Case enumPricingTableType.ExtraCharges
+                Case enumPricingTableType.ExtraCharge
                     sResult &= vbCrLf & vbTab & " LEFT JOIN [ExtraCharge] " & sAlias & " ON " & sAlias & ".ID = " & sPHFieldName
                 Case Else
                     ' The exception is caught below and reported through Err_Handler, and the
                     ' method then returns an empty join. For other users only a debug line is
                     ' written. Either way, any column that reads this alias will fail in SQL.
-                    If _typConnection.chlHandler.SecurityObject.IsSuperUser Then
+                    If CBool(CallByName(_typConnection.chlHandler.SecurityObject, "IsSuperUser", CallType.Get)) Then
                         Throw New Exception("Enum description missing in GetSQL_TableJoins for Enum value: " &
                                             typTable.TableTypeEnum.ToString & vbCrLf & "This will probably result in many more errors and should be reported to Support")
                     Else

@@ -279,7 +279,7 @@ Public Class clsPOSAttribute
                 ' The reference type is resolved from the POS_ATTRIBUTE_REFERENCE parameter
                 ' class by that table name, so attribute rows are keyed by table plus object
                 ' ID.
-                typPOSAttribute.ReferenceTypeID = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.TimeStamp, attTableAttribute.Name, False).ID
+                typPOSAttribute.ReferenceTypeID = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.DateField1, attTableAttribute.Name, False).ID
                 typPOSAttribute.AttributeList = GetPOSAttributes("WHERE ReferenceTypeID = " & typPOSAttribute.ReferenceTypeID & " AND ReferenceID = " & typPOSAttribute.ID, typConnection)
             End If
         Catch ex As Exception

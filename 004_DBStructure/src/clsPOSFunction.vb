@@ -32,7 +32,7 @@ Public Class clsPOSFunction
 
                         ' Looked up on every call, since the reference type is not a column of
                         ' [POSFunction].
-                        Dim lReferenceTypeID As Long = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.ClassObj, ePOSAttributeReference.PosFunction, False).ID
+                        Dim lReferenceTypeID As Long = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.NumField1, ePOSAttributeReference.PosFunction, False).ID
                         typPOSFunction.ReferenceTypeID = lReferenceTypeID
 
                     End With
@@ -79,7 +79,7 @@ Public Class clsPOSFunction
                             typPOSFunction.Description = .Item("Description").ToString
 
                             ' Looked up once per row.
-                            Dim lReferenceTypeID As Long = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.ClassObj, ePOSAttributeReference.PosFunction, False).ID
+                            Dim lReferenceTypeID As Long = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.NumField1, ePOSAttributeReference.PosFunction, False).ID
                             typPOSFunction.ReferenceTypeID = lReferenceTypeID
 
                             Collection.Add(typPOSFunction)
@@ -154,7 +154,7 @@ Public Class clsPOSFunction
 
             ' Children are tagged with the reference type for POS functions so they are told apart
             ' from children of other entity kinds that share the same ID values.
-            typPOSFunction.ReferenceTypeID = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.ClassObj, ePOSAttributeReference.PosFunction, False).ID
+            typPOSFunction.ReferenceTypeID = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.NumField1, ePOSAttributeReference.PosFunction, False).ID
 
             For Each attribute In typPOSFunction.AttributeList
                 attribute.ReferenceID = typPOSFunction.ID

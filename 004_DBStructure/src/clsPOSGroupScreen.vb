@@ -18,9 +18,9 @@ Public Class clsPOSGroupScreen
       datIS_DateTimeUTCTr = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
       ' Only Disaster counts as a failure. A True result means no rows, and the new, blank entity
       ' is returned unchanged.
-      If datIS_DateTimeUTCTr <> True_False.Disaster Then
+      If datIS_DateTimeUTCTr <> TrueFalseErrorType.Error Then
 
-        If datIS_DateTimeUTCTr = True_False.False Then
+        If datIS_DateTimeUTCTr = TrueFalseErrorType.False Then
 
           ' iRow must be below the row count. If it isn't, the exception goes to the handler and
           ' the blank entity is still returned.
@@ -52,11 +52,11 @@ Public Class clsPOSGroupScreen
 
     Try
       datIS_DateTimeUTCTr = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
-      If datIS_DateTimeUTCTr <> True_False.Disaster Then
+      If datIS_DateTimeUTCTr <> TrueFalseErrorType.Error Then
 
         ' An empty dataset gives an empty list, never Nothing. If a row fails partway through, the
         ' rows already added are still returned.
-        If datIS_DateTimeUTCTr = True_False.False Then
+        If datIS_DateTimeUTCTr = TrueFalseErrorType.False Then
 
           For Each MyRow As DataRow In dtsDataset.Tables(0).Rows
             Dim typPOSGroupScreen As New cls_POSGroupScreen

@@ -30,7 +30,7 @@ Public Class clsPOSImage
                         ' ReferenceTypeID is not a column. It is looked up from the
                         ' POS_ATTRIBUTE_REFERENCE parameter for the Image kind, so every image
                         ' gets the same value.
-                        Dim lPOSAttrRefId = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.typGet, ePOSAttributeReference.Image, False).ID
+                        Dim lPOSAttrRefId = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.NumField1, ePOSAttributeReference.Image, False).ID
                         typNewPOSAttribute.ReferenceTypeID = lPOSAttrRefId
                     End With
 
@@ -59,7 +59,7 @@ Public Class clsPOSImage
                         typTemp.Description = row.Item("Description").ToString
 
                         ' Every row gets the same reference ID, looked up once for each row.
-                        Dim lPOSAttrRefId = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.typGet, ePOSAttributeReference.Image, False).ID
+                        Dim lPOSAttrRefId = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.NumField1, ePOSAttributeReference.Image, False).ID
                         typTemp.ReferenceTypeID = lPOSAttrRefId
                         lstPOSAttributes.Add(typTemp)
                     Next

@@ -115,7 +115,7 @@ Public Class clsPOSProduct
             typPOSProduct.ID = typConnection.dbcConnector.Identity
 
             'Get reference ID for Reference
-            typPOSProduct.ReferenceTypeID = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", LANTAVIA.Enums.ReturnTypes.Structure, LANTAVIA.Enums.ePOSAttributeReference.POSProduct, False).ID
+            typPOSProduct.ReferenceTypeID = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", LANTAVIA.Enums.ReturnTypes.NumField1, LANTAVIA.Enums.ePOSAttributeReference.POSProduct, False).ID
 
             'Add all the ordered attributes
             For Each _typPOSAttribute As cls_POSAttribute In typPOSProduct.AttributeList

@@ -41,7 +41,7 @@ Public Class clsPOSTreeList
 						' ReferenceTypeID is not a column. It is the fixed parameter for the
 						' POSTreeList attribute reference, so every loaded item gets the same
 						' value.
-						Dim lReference As Long = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.direct, ePOSAttributeReference.POSTreeList, False).ID
+						Dim lReference As Long = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.NumField1, ePOSAttributeReference.POSTreeList, False).ID
 						objPOSTreeList.ReferenceTypeID = lReference
 					End With
 				End If
@@ -78,7 +78,7 @@ Public Class clsPOSTreeList
 
 							' This lookup runs once per row. For 100 rows it makes 100 calls
 							' that all return the same ID.
-							Dim lReference As Long = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.direct, ePOSAttributeReference.POSTreeList, False).ID
+							Dim lReference As Long = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.NumField1, ePOSAttributeReference.POSTreeList, False).ID
 							.ReferenceTypeID = lReference
 						End With
 
@@ -158,7 +158,7 @@ Public Class clsPOSTreeList
 			' the connector. The attributes below take this ID as their ReferenceID, so this
 			' line has to stay ahead of them.
 			typPOSTreeList.ID = typConnection.dbcConnector.Identity
-			Dim lReference As Long = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.direct, ePOSAttributeReference.POSTreeList, False).ID
+			Dim lReference As Long = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.NumField1, ePOSAttributeReference.POSTreeList, False).ID
 			typPOSTreeList.ReferenceTypeID = lReference
 
 			' Each attribute is tied to the new row through its ID and reference type before

@@ -32,7 +32,7 @@ Public Class clsPackageNumberStatusVar
 
    Public Shared Function GetValue(ByVal eStatus As ePackageNumberStatus _
                                   , ByVal typConnection As IConnectionVars _
-                                  , Optional ByVal eField As ReturnTypes = ReturnTypes.None) As String
+                                  , Optional ByVal eField As ReturnTypes = ReturnTypes.ID) As String
       Dim sReturn As String = ""
       Try
          ' If the load fails, the view stays Nothing and the next call tries to load it again.

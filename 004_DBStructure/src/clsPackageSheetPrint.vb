@@ -194,7 +194,7 @@ Public Class clsPackageSheetPrint
             clsPrinting.GetPrintingImages(_sPages(0), _hstImages, typConnection)
             Dim preview As New Print_Preview.PrintPreview(False)
             ' Template editing in the preview is enabled only for super users.
-            preview.EditingMode = typConnection.chlHandler.SecurityObject.IsSuperUser
+            preview.EditingMode = CBool(CallByName(typConnection.chlHandler.SecurityObject, "IsSuperUser", CallType.Get))
             preview.PrintPreview(_sPages, typConnection.chlHandler.ApplicationObject, _hstImages, Nothing)
 
         Catch ex As Exception

@@ -142,7 +142,7 @@ Public Class clsParamVar
                                    ByVal sParamName As String,
                                    ByVal eSearchField As ReturnTypes,
                                    ByVal objSearchValue As Object,
-                                   Optional ByVal eReturnField As ReturnTypes = ReturnTypes.Long_Value,
+                                   Optional ByVal eReturnField As ReturnTypes = ReturnTypes.ID,
                                    Optional bForceReloadParam As Boolean = False) As Boolean
         GetFlag = False
         Try
@@ -166,7 +166,7 @@ Public Class clsParamVar
                                     ByVal sParamName As String,
                                     ByVal eSearchField As ReturnTypes,
                                     ByVal objSearchValue As Object,
-                                    Optional ByVal eReturnField As ReturnTypes = ReturnTypes.Long_Value,
+                                    Optional ByVal eReturnField As ReturnTypes = ReturnTypes.ID,
                                     Optional bForceReloadParam As Boolean = False,
                                     Optional bActiveOnly As Boolean = False) As String
 
@@ -186,7 +186,7 @@ Public Class clsParamVar
             ' Enum member names are used as column names, so every ReturnTypes member used here
             ' must match a column in the parameter table.
             sCondition = eSearchField.ToString & " = "
-            ' Numeric types are appended unquoted. For example, an Int32 42 gives "Long_Value =
+            ' Numeric types are appended unquoted. For example, an Int32 42 gives "ID =
             ' 42". All other types go through Str2RowFilter.
             Select Case objSearchValue.GetType.Name.ToUpper
                 Case "STRING"
@@ -229,7 +229,7 @@ Public Class clsParamVar
     Public Shared Function GetValue(ByVal typConnection As IConnectionVars,
                                      ByVal sParamName As String,
                                      ByVal sRowFilter As String,
-                                     Optional ByVal eReturnField As ReturnTypes = ReturnTypes.Long_Value
+                                     Optional ByVal eReturnField As ReturnTypes = ReturnTypes.ID
                                      ) As String
 
         GetValue = String.Empty
@@ -267,7 +267,7 @@ Public Class clsParamVar
                                            ByVal sParamName As String,
                                            ByVal eSearchField As ReturnTypes,
                                            ByVal sSearchValue As String,
-                                           Optional ByVal eReturnField As ReturnTypes = ReturnTypes.Quantity,
+                                           Optional ByVal eReturnField As ReturnTypes = ReturnTypes.NumField1,
                                            Optional bForceReloadParam As Boolean = False,
                                            Optional bActiveOnly As Boolean = False) As Decimal
         Dim dblValue As Decimal
@@ -321,7 +321,7 @@ Public Class clsParamVar
                                             ByVal sParamName As String,
                                             ByVal eSearchField As ReturnTypes,
                                             ByVal sSearchValue As String,
-                                            Optional ByVal eReturnField As ReturnTypes = ReturnTypes.Date_Value,
+                                            Optional ByVal eReturnField As ReturnTypes = ReturnTypes.DateField1,
                                             Optional bForceReloadParam As Boolean = False,
                                             Optional bActiveOnly As Boolean = False) As Date
         Dim dtValue As Date
@@ -377,7 +377,7 @@ Public Class clsParamVar
     Public Shared Function GetNumericValueByRowFilter(ByVal typConnection As IConnectionVars,
                                                       ByVal sParamName As String,
                                                       ByVal sRowFilter As String,
-                                                      Optional ByVal eReturnField As ReturnTypes = ReturnTypes.Long_Value) As Decimal
+                                                      Optional ByVal eReturnField As ReturnTypes = ReturnTypes.ID) As Decimal
 
         GetNumericValueByRowFilter = 0
 
@@ -414,7 +414,7 @@ Public Class clsParamVar
     Public Shared Function GetEnum(ByVal typConnection As IConnectionVars,
                                    ByVal sParamName As String,
                                    ByVal lID As Long,
-                                   Optional ByVal eEnumField As ReturnTypes = ReturnTypes.Quantity,
+                                   Optional ByVal eEnumField As ReturnTypes = ReturnTypes.NumField1,
                                    Optional bForceReloadParam As Boolean = False) As Integer
         GetEnum = -9999
         Try
@@ -443,7 +443,7 @@ Public Class clsParamVar
     Public Shared Function GetID(ByVal typConnection As IConnectionVars,
                                  ByVal sParamName As String,
                                  ByVal eEnumValue As Integer,
-                                 Optional ByVal eEnumField As ReturnTypes = ReturnTypes.Quantity,
+                                 Optional ByVal eEnumField As ReturnTypes = ReturnTypes.NumField1,
                                  Optional bForceReloadParam As Boolean = False) As Long
         GetID = 0L
         Try
@@ -465,7 +465,7 @@ Public Class clsParamVar
         End Try
     End Function
     ''' <summary>
-    ''' Looks up the list entry whose Long_Value equals lParamID. If the result has ID 0, the cached
+    ''' Looks up the list entry whose ID equals lParamID. If the result has ID 0, the cached
     ''' list is dropped and the lookup is tried once more from a fresh load.
     ''' </summary>
     Public Shared Function GetClass(typConnection As IConnectionVars,
@@ -476,7 +476,7 @@ Public Class clsParamVar
         Try
             ' lParamID is passed as Object, so this call resolves to the ReturnTypes/Object
             ' overload below, not to this one.
-            GetClass = GetClass(typConnection, sParamName, ReturnTypes.Long_Value, lParamID, bForceReloadParam)
+            GetClass = GetClass(typConnection, sParamName, ReturnTypes.ID, lParamID, bForceReloadParam)
 
             ' Workaround for now
             If GetClass.ID = 0 Then
@@ -484,7 +484,7 @@ Public Class clsParamVar
                 ' again.
                 Reset(typConnection, sParamName)
 
-                GetClass = GetClass(typConnection, sParamName, ReturnTypes.Long_Value, lParamID, bForceReloadParam)
+                GetClass = GetClass(typConnection, sParamName, ReturnTypes.ID, lParamID, bForceReloadParam)
             End If
 
         Catch ex As Exception

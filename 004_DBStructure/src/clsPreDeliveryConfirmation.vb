@@ -267,7 +267,7 @@ Public Class clsPreDeliveryConfirmation
                 ' The result enum is read from the Notes field of the PREDELIVERY_CONFIRM_RESULT
                 ' parameter for this line's ConfirmResultID. Val turns empty or non-numeric Notes
                 ' into 0.
-                line._eResult = CInt(Val(clsParamVar.GetValue(typConnection, "PREDELIVERY_CONFIRM_RESULT", ReturnTypes.Notes, line.ConfirmResultID, ReturnTypes.ID, False, False)))
+                line._eResult = CInt(Val(clsParamVar.GetValue(typConnection, "PREDELIVERY_CONFIRM_RESULT", ReturnTypes.ID, line.ConfirmResultID, ReturnTypes.ID, False, False)))
                 line._eDocumentType = CInt(line.ReferenceTableTypeID)
 
                 ' This first pass only marks lines and writes nothing. A line of any other
@@ -311,7 +311,7 @@ Public Class clsPreDeliveryConfirmation
                 Dim bSilent As Boolean = False
                 Dim bContinueWithoutSaving As Boolean = False
 
-                typLock_Manifest = clsRecordLock.Populate(clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", enumRecordLockType.Manifest_ID, ReturnTypes.ID, False), typTMS_PreDeliveryConfirmation.ManifestID, typConnection, "")
+                typLock_Manifest = clsRecordLock.Populate(clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", eRecordLockType.Manifest, ReturnTypes.ID, False), typTMS_PreDeliveryConfirmation.ManifestID, typConnection, "")
                 ' CheckLock must return False, meaning the manifest is not locked. True or an
                 ' error both stop here before anything is changed.
                 If clsRecordLock.CheckLock(typLock_Manifest, bTryNoLock, typConnection, sLockCheckMessage, sLockCheckDetails, bSilent, bContinueWithoutSaving, 0) <> TrueFalseErrorType.False Then
@@ -329,9 +329,9 @@ Public Class clsPreDeliveryConfirmation
             End If
 
             Dim oTracking As New clsTrackingParams(typConnection)
-            Dim lRecordLockType_Cons As Long = clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", enumRecordLockType.Consignment_ID, ReturnTypes.ID, False)
-            Dim lRecordLockType_CustOrder As Long = clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", enumRecordLockType.CustomerOrder_ID, ReturnTypes.ID, False)
-            Dim lRecordLockType_StockOrder As Long = clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", enumRecordLockType.StockOrder_ID, ReturnTypes.ID, False)
+            Dim lRecordLockType_Cons As Long = clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", eRecordLockType.Consignment, ReturnTypes.ID, False)
+            Dim lRecordLockType_CustOrder As Long = clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", eRecordLockType.CustomerOrder, ReturnTypes.ID, False)
+            Dim lRecordLockType_StockOrder As Long = clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", eRecordLockType.StockOrder, ReturnTypes.ID, False)
             Dim sLockMessage As String = ""
             Dim sDeleteLockMessage As String = ""
             Dim sTableName As String = ""
@@ -1261,7 +1261,7 @@ Public Class clsPreDeliveryConfirmation
 
                             ' Recomputed from the parameter's Notes field, the same source
                             ' RemoveInvalidFromManifest uses.
-                            confirmLine._eResult = CInt(Val(clsParamVar.GetValue(typConnection, "PREDELIVERY_CONFIRM_RESULT", ReturnTypes.Notes, confirmLine.ConfirmResultID, ReturnTypes.ID, False, False)))
+                            confirmLine._eResult = CInt(Val(clsParamVar.GetValue(typConnection, "PREDELIVERY_CONFIRM_RESULT", ReturnTypes.ID, confirmLine.ConfirmResultID, ReturnTypes.ID, False, False)))
 
                             If confirmLine._eResult = enumResult.Complete Then
 

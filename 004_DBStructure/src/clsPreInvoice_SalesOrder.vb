@@ -29,7 +29,7 @@ Public Class clsPreInvoice_SalesOrder
             ' Cached in a shared field, so the lookup runs only once per process and is shared by
             ' every connection afterwards.
             If _sExtraCharge = "" Then
-                _sExtraCharge = typConnection.prmParameters.GetParamID("TRANSLATIONS", SearchParam_Types.eDescription, "Extra Charge", SearchParam_SortByTypes.eSortText)
+                _sExtraCharge = typConnection.prmParameters.GetParamID("TRANSLATIONS", SearchParam_Types.Description, "Extra Charge", SearchParam_SortByTypes.eSortText)
             End If
 
             'Declare variables
@@ -259,7 +259,7 @@ Public Class clsPreInvoice_SalesOrder
                 _lInvoiceTypeID = CLng(Val(typConnection.prmParameters.GetParamID("INVOICE_RECORD_TYPE", SearchParam_Types.eEquals, 1, SearchParam_SortByTypes.eSortInteger)))
                 _lCreditNoteTypeID = CLng(Val(typConnection.prmParameters.GetParamID("INVOICE_RECORD_TYPE", SearchParam_Types.eEquals, 2, SearchParam_SortByTypes.eSortInteger)))
                 _lSalesInvoiceTypeID = CLng(Val(typConnection.prmParameters.GetParamID("INVOICE_RUN_TYPE", SearchParam_Types.eEquals, 7, SearchParam_SortByTypes.eSortInteger)))
-                _lExciseDutyID = CLng(Val(typConnection.prmParameters.GetParamID("SALES_EXTRA_CHARGES", SearchParam_Types.eNumField1, 1, SearchParam_SortByTypes.eSortInteger)))
+                _lExciseDutyID = CLng(Val(typConnection.prmParameters.GetParamID("SALES_EXTRA_CHARGES", SearchParam_Types.NumField1, 1, SearchParam_SortByTypes.eSortInteger)))
             End If
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
@@ -308,7 +308,7 @@ Public Class clsPreInvoice_SalesOrder
                 dsBatches = clsSalesOrderBatchDetail.GetSalesOrderBatchDetails(typSalesOrder, typConnection, False)
                 dsCharges = clsSalesOrderExtraCharge.GetSalesOrderExtraCharges(typSalesOrder, typConnection)
 
-                If typConnection.dbcConnector.DatasetIsEmpty(dsLines) = DBCaller.eErrorType.eIsError Then
+                If typConnection.dbcConnector.DatasetIsEmpty(dsLines) = TrueFalseErrorType.Error Then
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                     Return False
                 End If
@@ -369,12 +369,12 @@ Public Class clsPreInvoice_SalesOrder
                     ' A warehouse prefix is combined with the CREDIT_NOTES auto-number note. With
                     ' no warehouse prefix, no prefix is passed at all.
                     If sNoPrefix <> "" Then
-                        sNoPrefix = clsParamVar.GetValue(typConnection, "AUTO_NUMBER", ReturnTypes.eVarNote, "CREDIT_NOTES", ReturnTypes.eVarDefault, False, False) & sNoPrefix
+                        sNoPrefix = clsParamVar.GetValue(typConnection, "AUTO_NUMBER", ReturnTypes.Code, "CREDIT_NOTES", ReturnTypes.ID, False, False) & sNoPrefix
                     End If
                     sSQL &= " SET " & sInvoiceVar & " = (" & clsCommonFunctions.GenerateNumber("CREDIT_NOTES", typConnection, sNoPrefix, "", False, "", 0, False) & ")"
                 Else 'add a record in the invoice table and generate number
                     If sNoPrefix <> "" Then
-                        sNoPrefix = clsParamVar.GetValue(typConnection, "AUTO_NUMBER", ReturnTypes.eVarNote, "INVOICE", ReturnTypes.eVarDefault, False, False) & sNoPrefix
+                        sNoPrefix = clsParamVar.GetValue(typConnection, "AUTO_NUMBER", ReturnTypes.Code, "INVOICE", ReturnTypes.ID, False, False) & sNoPrefix
                     End If
                     sSQL &= " SET " & sInvoiceVar & " = (" & clsCommonFunctions.GenerateNumber("INVOICE", typConnection, sNoPrefix, "", False, "", 0, False) & ")"
                 End If
@@ -519,12 +519,12 @@ Public Class clsPreInvoice_SalesOrder
 
             If typSalesOrder.IsCreditNote Then
                 If sNoPrefix <> "" Then
-                    sNoPrefix = clsParamVar.GetValue(typConnection, "AUTO_NUMBER", ReturnTypes.eVarNote, "CREDIT_NOTES", ReturnTypes.eVarDefault, False, False) & sNoPrefix
+                    sNoPrefix = clsParamVar.GetValue(typConnection, "AUTO_NUMBER", ReturnTypes.Code, "CREDIT_NOTES", ReturnTypes.ID, False, False) & sNoPrefix
                 End If
                 sSQL &= " SET " & sInvoiceVar & " = (" & clsCommonFunctions.GenerateNumber("CREDIT_NOTES", typConnection, sNoPrefix, "", False, "", 0, False) & ")"
             Else 'add a record in the invoice table and generate number
                 If sNoPrefix <> "" Then
-                    sNoPrefix = clsParamVar.GetValue(typConnection, "AUTO_NUMBER", ReturnTypes.eVarNote, "INVOICE", ReturnTypes.eVarDefault, False, False) & sNoPrefix
+                    sNoPrefix = clsParamVar.GetValue(typConnection, "AUTO_NUMBER", ReturnTypes.Code, "INVOICE", ReturnTypes.ID, False, False) & sNoPrefix
                 End If
                 sSQL &= " SET " & sInvoiceVar & " = (" & clsCommonFunctions.GenerateNumber("INVOICE", typConnection, sNoPrefix, "", False, "", 0, False) & ")"
             End If

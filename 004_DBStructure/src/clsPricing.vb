@@ -1101,7 +1101,7 @@ Public Class clsPricing
             ' TrueFalseErrorType.True selects quantity breaks.
             If typPricingSearch.IsQuantityBreak = TrueFalseErrorType.Err Then
                 'Search was having to indicate whether QBreak but didnt !
-                typPricing = clsParamVar.GetClass(typConnection, "PRICING_CODE", ReturnTypes.DBValue, typPricingSearch.PricingCodeID, False)
+                typPricing = clsParamVar.GetClass(typConnection, "PRICING_CODE", ReturnTypes.ID, typPricingSearch.PricingCodeID, False)
                 bPEDQBreak = (typPricing.FlagField1 = TrueFalseErrorType.True)
             Else
                 bPEDQBreak = (typPricingSearch.IsQuantityBreak = TrueFalseErrorType.True)
@@ -1826,7 +1826,7 @@ Public Class clsPricing
 
                         ' FlagField3 of the PRICING_CODE parameter is read for this code.
                         ' Neighbour end dates are adjusted below only when that flag is False.
-                        bAllowLogging = clsParamVar.GetFlag(typConnection, "PRICING_CODE", ReturnTypes.DBValue, typPHeader.PricingCodeID, ReturnTypes.FlagField3, False)
+                        bAllowLogging = clsParamVar.GetFlag(typConnection, "PRICING_CODE", ReturnTypes.ID, typPHeader.PricingCodeID, ReturnTypes.FlagField3, False)
                         If bAllowLogging = False Then
                             bLogged = True
                         End If

@@ -48,7 +48,7 @@ Public Class clsPricingCode
 		Dim lReturn As Long = 0
 		Try
 			' The PRICINGCODE_TYPE row is found by its SpecialCode matching the enum value.
-			Dim typParamG As LANTAVIA.Entities.cls_Param = clsParamVar.GetClass(typConnection, "PRICINGCODE_TYPE", ReturnTypes.SpecialCode, eType, True)
+			Dim typParamG As LANTAVIA.Entities.cls_Param = clsParamVar.GetClass(typConnection, "PRICINGCODE_TYPE", ReturnTypes.NumField1, eType, True)
 			If typParamG Is Nothing Then
 				' 0 when no row matches the type.
 				Return lReturn
@@ -76,7 +76,7 @@ Public Class clsPricingCode
 		Try
 			' Matches by code name, sorted by NumField1. Any failure is reported and 0 is
 			' returned.
-			lReturn = CLng(typConnection.prmParameters.GetParamID("PRICING_CODE", SearchParam_Types.Code, sPricingCode, SearchParam_SortByTypes.NumField1))
+			lReturn = CLng(typConnection.prmParameters.GetParamID("PRICING_CODE", SearchParam_Types.Code_EqualTo, sPricingCode, SearchParam_SortByTypes.NumField1))
 		Catch ex As Exception
 			typConnection.chlHandler.Err_Handler(msthis, ex, MsgBoxStyle.Critical)
 		End Try
@@ -96,7 +96,7 @@ Public Class clsPricingCode
 		Try
 			' Two-step lookup. The enum value is matched against SpecialCode of
 			' INTERNAL_PRICING_CODE to get that row's ID.
-			Dim internalID As Long = clsParamVar.GetID(typConnection, "INTERNAL_PRICING_CODE", CInt(eInternalPricingCode), ReturnTypes.SpecialCode, False)
+			Dim internalID As Long = clsParamVar.GetID(typConnection, "INTERNAL_PRICING_CODE", CInt(eInternalPricingCode), ReturnTypes.NumField1, False)
 			' Then finds the PRICING_CODE row whose NumField1 holds that internal code ID.
 			lReturn = clsParamVar.GetID(typConnection, "PRICING_CODE", CInt(internalID), ReturnTypes.NumField1, False)
 		Catch ex As Exception
@@ -227,9 +227,9 @@ Public Class clsPricingCode
 			Dim lValue As String = ""
 			Select Case eFeatureFlag
 				Case enumPricingTableFeature.AllowBlanks
-					lValue = clsParamVar.GetValue(typConnection, "PRICING_CODE_TABLE_FEATURES", strSearch, ReturnTypes.Numfield3)
+					lValue = clsParamVar.GetValue(typConnection, "PRICING_CODE_TABLE_FEATURES", strSearch, ReturnTypes.NumField3)
 				Case enumPricingTableFeature.HideInactive
-					lValue = clsParamVar.GetValue(typConnection, "PRICING_CODE_TABLE_FEATURES", strSearch, ReturnTypes.Numfield4)
+					lValue = clsParamVar.GetValue(typConnection, "PRICING_CODE_TABLE_FEATURES", strSearch, ReturnTypes.NumField4)
 			End Select
 			' Val reads only a leading number, so an empty or non-numeric value gives 0 and
 			' the flag is False. Unknown leaves lValue empty, so it is always False.
@@ -260,7 +260,7 @@ Public Class clsPricingCode
 			' INTERNAL_PRICING_CODE ID.
 			Dim lInternalCodeTypeID As Long = Val(clsParamVar.GetValue(typConnection, "PRICING_CODE", ReturnTypes.ID, lPricingCodeID, ReturnTypes.NumField1, False, False))
 			' SpecialCode of that internal row holds the enum value.
-			eResult = Val(clsParamVar.GetValue(typConnection, "INTERNAL_PRICING_CODE", ReturnTypes.ID, lInternalCodeTypeID, ReturnTypes.SpecialCode, False, False))
+			eResult = Val(clsParamVar.GetValue(typConnection, "INTERNAL_PRICING_CODE", ReturnTypes.ID, lInternalCodeTypeID, ReturnTypes.Code, False, False))
 		Catch ex As Exception
 			' After the error is reported the result is 0.
 			typConnection.chlHandler.Err_Handler(MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)

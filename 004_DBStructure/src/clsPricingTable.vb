@@ -21,13 +21,13 @@ Public Class clsPricingTable
             Case enumPricingTableType.ChargeZoneAddress, enumPricingTableType.ChargeZoneWarehouse : typGetDetails = New clsTMS_Depot
             Case enumPricingTableType.PickupDeliveryArea, enumPricingTableType.PickupDeliveryAreaWarehouse : typGetDetails = New clsPickupDeliveryArea
             ' Sender and receiver share one lookup class.
-            Case enumPricingTableType.SenderID, enumPricingTableType.ReceiverID : typGetDetails = New clsSenderReceiver
+            Case enumPricingTableType.Sender, enumPricingTableType.Receiver : typGetDetails = New clsSenderReceiver
             Case enumPricingTableType.Principal : typGetDetails = New clsPrincipal
-            Case enumPricingTableType.Subcontractor : typGetDetails = New clsSubcontractor
-            Case enumPricingTableType.SubcontractorZone : typGetDetails = New clsTMS_SubcontractorZone
+            Case enumPricingTableType.TransportContractor : typGetDetails = New clsSubcontractor
+            Case enumPricingTableType.SubContractorZone : typGetDetails = New clsTMS_SubcontractorZone
             Case enumPricingTableType.Driver : typGetDetails = New clsDriver
             Case enumPricingTableType.Warehouse : typGetDetails = New clsWarehouse
-            Case enumPricingTableType.ProductID : typGetDetails = New clsProduct
+            Case enumPricingTableType.Product : typGetDetails = New clsProduct
             ' Service providers use the same lookup class as creditors.
             Case enumPricingTableType.ServiceProviderID : typGetDetails = New clsCreditor
             Case enumPricingTableType.RouteHeader : typGetDetails = New clsRouteHeader
@@ -49,9 +49,9 @@ Public Class clsPricingTable
                     enumPricingTableType.ServiceCode,
                     enumPricingTableType.Commodity,
                     enumPricingTableType.ChargeType,
-                    enumPricingTableType.TotalCubic,
+                    enumPricingTableType.TotalCubicRange,
                     enumPricingTableType.ConsignmentType,
-                    enumPricingTableType.TotalItems,
+                    enumPricingTableType.TotalItemRange,
                     enumPricingTableType.PalletType
 
                 ' These types are known but have no lookup object. They get the same Nothing as an

@@ -57,7 +57,7 @@ Public Class clsPrintManifest
         Get
             ' Re-read on every Get, so a value assigned through the setter is replaced on the next
             ' read.
-            _bPrintManifestConsignment = clsParamVar.GetEnum(typConnection, "YESNO", _typManifestDefaults(typConnection).GetValue_DefaultValue("PRINT_MANIFEST_CONNOTE"), ReturnTypes.Integer, False) = YesNoType.Yes
+            _bPrintManifestConsignment = clsParamVar.GetEnum(typConnection, "YESNO", _typManifestDefaults(typConnection).GetValue_DefaultValue("PRINT_MANIFEST_CONNOTE"), ReturnTypes.NumField1, False) = YesNoType.Yes
 
             Return _bPrintManifestConsignment
         End Get
@@ -80,7 +80,7 @@ Public Class clsPrintManifest
     Private Shared _bPrintClientInvoice As Boolean = False
     Public Shared Property PrintClientInvoice(ByVal typConnection As IConnectionVars) As Boolean
         Get
-            _bPrintClientInvoice = clsParamVar.GetEnum(typConnection, "YESNO", _typManifestDefaults(typConnection).GetValue_DefaultValue("PRINT_THIRD_PARTY_INVOICE"), ReturnTypes.Integer, False) = YesNoType.Yes
+            _bPrintClientInvoice = clsParamVar.GetEnum(typConnection, "YESNO", _typManifestDefaults(typConnection).GetValue_DefaultValue("PRINT_THIRD_PARTY_INVOICE"), ReturnTypes.NumField1, False) = YesNoType.Yes
 
             Return _bPrintClientInvoice
         End Get
@@ -170,7 +170,7 @@ Public Class clsPrintManifest
             _sSPAFormat = sSPAFormat
             _typManifest = clsTMS_Manifest.GetTMS_Manifest(lManifestID, typConnection, False)
 
-            _eManifestStatus = CType(clsParamVar.GetValue(typConnection, "MANIFEST_STATUS", ReturnTypes.Enum_4, _typManifest.StatusID, ReturnTypes.Integer, False, False), e_ManifestStatus)
+            _eManifestStatus = CType(clsParamVar.GetValue(typConnection, "MANIFEST_STATUS", ReturnTypes.ID, _typManifest.StatusID, ReturnTypes.NumField1, False, False), e_ManifestStatus)
 
             sSQL = clsGridInfo.GetSQLStatement("WHERE [NAME] = 'prnManifestPrintQuery'", typConnection).SQL_Statement.Replace("%ManifestID%", lManifestID.ToString)
             sSQL = sSQL.Replace("%LangID%", sysInfo.CurrentLanguageID.ToString)
@@ -204,7 +204,7 @@ Public Class clsPrintManifest
                     End If
 
                     lFreightTypeID = _typConsignment.FreightTypeID
-                    _sFreightType = clsParamVar.GetValue(typConnection, "FREIGHT_TYPE", ReturnTypes.Enum_4, lFreightTypeID, ReturnTypes.String, False, False)
+                    _sFreightType = clsParamVar.GetValue(typConnection, "FREIGHT_TYPE", ReturnTypes.ID, lFreightTypeID, ReturnTypes.ID, False, False)
 
                 Catch ex As Exception
                 End Try
@@ -976,7 +976,7 @@ Public Class clsPrintManifest
 
             ' Add the DG Documentation if necessary
             ' (format contstant is set to YesNoType.No)
-            If Val(_typManifestDefaults(typConnection).GetValue("MANIFEST_DG_DOCUMENT", EnumReturnValue.DefaultValue)) <> clsYesNoVar.GetValue(typConnection, YesNoType.No, ReturnTypes.Enum_4) And bAnyDangerousGoods Then
+            If Val(_typManifestDefaults(typConnection).GetValue("MANIFEST_DG_DOCUMENT", EnumReturnValue.DefaultValue)) <> clsYesNoVar.GetValue(typConnection, YesNoType.No, ReturnTypes.ID) And bAnyDangerousGoods Then
                 Dim iPages As Integer = _sPages.Length
 
                 ' InitDGDocument replaces _dtvView, so nothing after this point can read the
@@ -1132,7 +1132,7 @@ Public Class clsPrintManifest
 
             ' If the manifest status is loadplan only, we need to temporarily change
             ' the page format constant to $$LOAD_PLAN
-            If _eManifestStatus = e_ManifestStatus.LoadPlan AndAlso Val(_typManifestDefaults(typConnection).GetValue("PRINT_LOAD_PLAN", EnumReturnValue.DefaultValue)) = Val(clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.Enum_4)) Then
+            If _eManifestStatus = e_ManifestStatus.LoadPlan AndAlso Val(_typManifestDefaults(typConnection).GetValue("PRINT_LOAD_PLAN", EnumReturnValue.DefaultValue)) = Val(clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.ID)) Then
                 bLoadPlan = True
             End If
 
@@ -2014,9 +2014,9 @@ DoneTimes:
             ' Any job type other than local delivery, including the default -1, uses the line-haul
             ' form settings and requires the mandatory flag for storage categories.
             If eManifestJobType = e_ManifestJobType.LocalDelivery Then
-                lManifestItemID = clsParamVar.GetID(typConnection, "LANTAVIA_FORMS_REPORT_ITEM", 1003, ReturnTypes.Integer, False)
+                lManifestItemID = clsParamVar.GetID(typConnection, "LANTAVIA_FORMS_REPORT_ITEM", 1003, ReturnTypes.NumField1, False)
             Else
-                lManifestItemID = clsParamVar.GetID(typConnection, "LANTAVIA_FORMS_REPORT_ITEM", 1002, ReturnTypes.Integer, False)
+                lManifestItemID = clsParamVar.GetID(typConnection, "LANTAVIA_FORMS_REPORT_ITEM", 1002, ReturnTypes.NumField1, False)
                 If Not ShowPrintStorageCategoriesLineHaul(typConnection) Then
                     bPrintStorageCategories = False
                 End If
@@ -2025,7 +2025,7 @@ DoneTimes:
             typManifestFormItem = cManifestFormsItem.GetFormsReportFormat(" WHERE [ReportItemID] = " & lManifestItemID)
 
             ' When the form defaults to printer output, the manifest is printed without preview.
-            If clsParamVar.GetEnum(typConnection, "LANTAVIA_FORMS_REPORT_DESTINATION", typManifestFormItem.DefaultOutputTypeID, ReturnTypes.Integer, False) = enumLANTAVIAFormsOutputDestination.Printer Then
+            If clsParamVar.GetEnum(typConnection, "LANTAVIA_FORMS_REPORT_DESTINATION", typManifestFormItem.DefaultOutputTypeID, ReturnTypes.NumField1, False) = enumLANTAVIAFormsOutputDestination.Printer Then
                 bPreviewManifest = False
             End If
 
@@ -2231,7 +2231,7 @@ DoneTimes:
             chkTempl = Nothing
             ' This reference type must match the one used to select documents in
             ' PrintDocumentStorageDocuments.
-            lTypeID = clsParamVar.GetID(typConnection, "DOC_STORAGE_REF_TYPE", 18, ReturnTypes.Integer, False)
+            lTypeID = clsParamVar.GetID(typConnection, "DOC_STORAGE_REF_TYPE", 18, ReturnTypes.NumField1, False)
             dvCategories = clsParamVar.GetParamDataView(typConnection, "DOCUMENT_STORAGE_CATEGORY", True, True)
             '' NumField1 in this parameter ID denotes the Reference Type
 
@@ -2372,7 +2372,7 @@ DoneTimes:
             Dim sFilename As String = ""
             Dim pstSettings As New Drawing.Printing.PrinterSettings
             Dim typFileContent As cls_FileStructure
-            Dim lConsignmentOrderTypeID As Int64 = clsParamVar.GetID(typConnection, "DOC_STORAGE_REF_TYPE", 18, ReturnTypes.Integer, False)
+            Dim lConsignmentOrderTypeID As Int64 = clsParamVar.GetID(typConnection, "DOC_STORAGE_REF_TYPE", 18, ReturnTypes.NumField1, False)
 
             sSQL &= " SELECT * FROM ( " & vbCrLf
             sSQL &= " SELECT "
@@ -2390,7 +2390,7 @@ DoneTimes:
             '' This will cause other lines to be ignored
             sSQL &= " INNER JOIN CustomerOrder ON CustomerOrder.ConsignmentID = TMS_ManifestLine.ConsignmentID " & vbCrLf
             sSQL &= " INNER JOIN DocumentStorage DOC ON DOC.ReferenceID = CustomerOrder.ID AND DOC.ReferenceTypeID = " & lConsignmentOrderTypeID & vbCrLf
-            sSQL &= " WHERE CustomerOrder.OperationalStatusID <> " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", 8, ReturnTypes.Integer, False) & vbCrLf
+            sSQL &= " WHERE CustomerOrder.OperationalStatusID <> " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", 8, ReturnTypes.NumField1, False) & vbCrLf
             sSQL &= " AND TMS_ManifestLine.ManifestID = " & lManifestID & vbCrLf
             sSQL &= " AND DOC.CategoryID IN (" & String.Join(",", dicCategoryPrinters.Keys) & ") "
             If lConsignmentID > 0 Then
@@ -2471,7 +2471,7 @@ DoneTimes:
 
             '' If Loadplans the report ID should also cange
 
-            If clsTMS_Manifest.GetManifestStatus(lManifestID, sStatus, typConnection) = clsParamVar.GetID(typConnection, "MANIFEST_STATUS", 0, ReturnTypes.Integer, False) AndAlso Val(_typManifestDefaults(typConnection).GetValue("PRINT_LOAD_PLAN", EnumReturnValue.DefaultValue)) = Val(clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.Enum_4)) Then 'Start here if Manifest status = "Loadplan"
+            If clsTMS_Manifest.GetManifestStatus(lManifestID, sStatus, typConnection) = clsParamVar.GetID(typConnection, "MANIFEST_STATUS", 0, ReturnTypes.NumField1, False) AndAlso Val(_typManifestDefaults(typConnection).GetValue("PRINT_LOAD_PLAN", EnumReturnValue.DefaultValue)) = Val(clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.ID)) Then 'Start here if Manifest status = "Loadplan"
 
                 ' Load-plan forms are used when the manifest's status matches the MANIFEST_STATUS
                 ' entry looked up above and PRINT_LOAD_PLAN is Yes. A job type other than line

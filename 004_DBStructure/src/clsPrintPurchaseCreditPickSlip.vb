@@ -81,7 +81,7 @@ Public Class clsPrintPurchaseCreditPickSlip
 				' The constructor runs before this line, so the shared _typDefaultValueVar used
 				' here already exists. Zero lines print when the setting equals the numeric value
 				' of a print "yes".
-				.PrintZeroLines = Val(_typDefaultValueVar.GetValue("PC_PRINTZEROLINES_PS", EnumReturnValue.VALUE_OBJECT)) = clsYesNoVar.GetValue(typConnection, YesNoType.Print, ReturnTypes.NUMBER)
+				.PrintZeroLines = Val(_typDefaultValueVar.GetValue("PC_PRINTZEROLINES_PS", EnumReturnValue.VALUE_OBJECT)) = clsYesNoVar.GetValue(typConnection, YesNoType.Print, ReturnTypes.ID)
 				.PrintDocument(True, typConnection)
 
 			End With
@@ -98,7 +98,7 @@ Public Class clsPrintPurchaseCreditPickSlip
 
 			With New clsPrintPurchaseCreditPickSlip(typPurchaseCredit, typConnection)
 				.IsDespatch = True
-				.PrintZeroLines = Val(_typDefaultValueVar.GetValue("PC_PRINTZEROLINES_DD", EnumReturnValue.VALUE_OBJECT)) = clsYesNoVar.GetValue(typConnection, YesNoType.Print, ReturnTypes.NUMBER)
+				.PrintZeroLines = Val(_typDefaultValueVar.GetValue("PC_PRINTZEROLINES_DD", EnumReturnValue.VALUE_OBJECT)) = clsYesNoVar.GetValue(typConnection, YesNoType.Print, ReturnTypes.ID)
 				.PrintDocument(True, typConnection)
 			End With
 		Catch ex As Exception

@@ -247,10 +247,10 @@ Public Class clsPrintPurchaseCreditRequest
             ' when the UI language changes, so labels follow the current language.
             If _hstPrintFormats Is Nothing Or typConnection.chlHandler.Language.CurrentLanguageID <> _lLastLanguageID Then
                 LoadFormats(typConnection)
-                _sTelephoneNo = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.ExactText, "Telephone", LANTAVIA.Enums.SearchParam_SortByTypes.CodeOnly)
-                _sFaxNumber = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.ExactText, "Fax", LANTAVIA.Enums.SearchParam_SortByTypes.CodeOnly)
-                _sRePrinted = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.ExactText, "Reprint", LANTAVIA.Enums.SearchParam_SortByTypes.CodeOnly)
-                _sContinued = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.ExactText, "(Cont.)", LANTAVIA.Enums.SearchParam_SortByTypes.CodeOnly)
+                _sTelephoneNo = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.ExactText, "Telephone", LANTAVIA.Enums.SearchParam_SortByTypes.Code)
+                _sFaxNumber = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.ExactText, "Fax", LANTAVIA.Enums.SearchParam_SortByTypes.Code)
+                _sRePrinted = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.ExactText, "Reprint", LANTAVIA.Enums.SearchParam_SortByTypes.Code)
+                _sContinued = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.ExactText, "(Cont.)", LANTAVIA.Enums.SearchParam_SortByTypes.Code)
             Else
                 ' Otherwise formats reload only when IsUpdatedSince reports a change after the
                 ' newest LastUpdated seen. Translated labels are not refreshed on this path.

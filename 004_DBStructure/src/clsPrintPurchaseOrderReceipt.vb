@@ -83,7 +83,7 @@ Public Class clsPrintPurchaseOrderReceipt
                 _typDefaultValueVar = New clsDefaultValueVar(typConnection, "PURCHASE_ORDER")
             End If
             ' UseQA is on only when its stored value equals the yes value.
-            If CLng(Val(_typDefaultValueVar.GetValue("UseQA", EnumReturnValue.Value))) = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.Value) Then
+            If CLng(Val(_typDefaultValueVar.GetValue("UseQA", EnumReturnValue.Value))) = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.ID) Then
                 _bUseQA = True
             End If
 

@@ -117,7 +117,7 @@ Public Class clsPrintWTForm
             ' Val yields 0 when the default value is empty or not numeric.
             Dim lWTaxFormat As Long = Val(_typDefault_CreditorPayment.GetValue("DEF_WTAX_FORMAT", EnumReturnValue.Code))
             'Get WTax Format
-            _typWTaxFormat = clsParamVar.GetClass(typConnection, "WTAX_FORMAT", ReturnTypes.ObjectReference, lWTaxFormat, False)
+            _typWTaxFormat = clsParamVar.GetClass(typConnection, "WTAX_FORMAT", ReturnTypes.ID, lWTaxFormat, False)
             ' The suffix selects format-specific templates. For example, TextField1 "A" makes the
             ' keys "DOCUMENT_HEADER_A", "LINE_DETAILS_A" and "DOCUMENT_FOOTER_A".
             If _typWTaxFormat.TextField1 <> "" Then
@@ -517,15 +517,15 @@ Public Class clsPrintWTForm
             Dim typLine As cls_WTFormPrintLine
 
             ' Start position for the stacked lines, taken from the Others tax type.
-            iLineLength = GetLinePosition(clsParamVar.GetClass(_typConnection, "WTAX_TYPE", ReturnTypes.ParamObject, eWTTaxType.Others, False))
+            iLineLength = GetLinePosition(clsParamVar.GetClass(_typConnection, "WTAX_TYPE", ReturnTypes.NumField1, eWTTaxType.Others, False))
             ' iHeaderHeight receives the LINE_DETAILS section height and is used as the spacing
             ' between stacked lines.
             sLineXML = GetReportXML("LINE_DETAILS" & _sFormatSuffix, iHeaderHeight)
 
             For Each typTaxLine As cls_FMS_WithholdingTax In _typWTForm.WTLines
                 'Get the earnings ParamClass object
-                typParam = clsParamVar.GetClass(_typConnection, "WTAX", ReturnTypes.ObjectReference, typTaxLine.TaxID, False)
-                typParamType = clsParamVar.GetClass(_typConnection, "WTAX_TYPE", ReturnTypes.ObjectReference, typParam.NumField2, False)
+                typParam = clsParamVar.GetClass(_typConnection, "WTAX", ReturnTypes.ID, typTaxLine.TaxID, False)
+                typParamType = clsParamVar.GetClass(_typConnection, "WTAX_TYPE", ReturnTypes.ID, typParam.NumField2, False)
 
                 'assign line heading
                 If typParamType.ID = 0 Or typParamType.NumField1 = 15.0 Then

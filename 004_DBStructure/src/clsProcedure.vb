@@ -199,7 +199,7 @@ Public Class clsProcedure
 
                 'Add entry to procedure history table for the procedure update
                 typVALLATRO_Procedure_Hist.ProcedureID = typVALLATRO_Procedure.ID
-                typVALLATRO_Procedure_Hist.Action = ActivityType.Updated
+                typVALLATRO_Procedure_Hist.Action = eProcedureHistoryAction.Update
                 typVALLATRO_Procedure_Hist.UserID = typConnection.chlHandler.UserID
                 typVALLATRO_Procedure_Hist.LogWhen = Now()
 
@@ -326,7 +326,7 @@ Public Class clsProcedure
 
                 'Add entry to procedure history table for the procedure insertion
                 typVALLATRO_Procedure_Hist.ProcedureID = typVALLATRO_Procedure.ID
-                typVALLATRO_Procedure_Hist.Action = ActivityType.Inserted
+                typVALLATRO_Procedure_Hist.Action = eProcedureHistoryAction.Create
                 typVALLATRO_Procedure_Hist.UserID = typConnection.chlHandler.UserID
                 typVALLATRO_Procedure_Hist.LogWhen = Now()
 

@@ -421,7 +421,7 @@ Partial Public Class clsProduct
                 ' the derived table, before the outer WHERE is added.
                 If (Not chlHandler.SecurityObject Is Nothing AndAlso Not chlHandler.SecurityObject.Permission("mnuProduct_EditPrototype")) Or _bSuppressPrototypes Then
                     'Security not given for prototypes (or we choose not to allow them)
-                    sSQL &= " WHERE      [Product].[IsPrototypeFlag] = " & eYesOrNo.No
+                    sSQL &= " WHERE      [Product].[IsPrototypeFlag] = " & YesNoType.No
                 End If
                 sSQL &= " ) As [Product] "
                 sSQL &= " WHERE "
@@ -461,13 +461,13 @@ Partial Public Class clsProduct
                     ' or unrecognised values add no filter.
                     Select Case Val(sSearch2)
                         Case eProductSearchFilterType.StockItems
-                            sTmpSQL = " NonInventoryItem = " & eYesOrNo.No
+                            sTmpSQL = " NonInventoryItem = " & YesNoType.No
                         Case eProductSearchFilterType.MakeItems
-                            sTmpSQL = " MakeItem = " & eYesOrNo.Yes
+                            sTmpSQL = " MakeItem = " & YesNoType.Yes
                         Case eProductSearchFilterType.BuyItems
-                            sTmpSQL = " BuyItem = " & eYesOrNo.Yes
+                            sTmpSQL = " BuyItem = " & YesNoType.Yes
                         Case eProductSearchFilterType.SaleableItems
-                            sTmpSQL = " NonSaleableItem = " & eYesOrNo.No
+                            sTmpSQL = " NonSaleableItem = " & YesNoType.No
                         Case Else
                             'If secondary search is set to "No Filter" we should see all;
                             'we don't need any special logic.
@@ -482,7 +482,7 @@ Partial Public Class clsProduct
 
                 ' When set, only kit products can match.
                 If KitProductsOnly Then
-                    sSQL &= " AND IsKitProduct = " & eYesOrNo.Yes
+                    sSQL &= " AND IsKitProduct = " & YesNoType.Yes
                 End If
 
             End If

@@ -251,10 +251,10 @@ Partial Public Class clsProduct
             ReDim alTopLevelAffectedIDs(0)
             'First get all batch cards not marked as completed via Parameter table
             'Batch cards can be marked as completed if the user manually marks them in the batch card
-            strCompletedBatchCardStatuses = clsParamVar.GetID(typConnection, "BATCH_CARD_STATUS", eBatchCardStatuses.RELEASED_FOR_USE, ReturnTypes.ParameterVariable, False)
+            strCompletedBatchCardStatuses = clsParamVar.GetID(typConnection, "BATCH_CARD_STATUS", eBatchCardStatus.RELEASED_FOR_USE, ReturnTypes.NumField1, False)
             strCompletedBatchCardStatuses &= ","
-            strCompletedBatchCardStatuses &= clsParamVar.GetID(typConnection, "BATCH_CARD_STATUS", eBatchCardStatuses.COMPLETED, ReturnTypes.ParameterVariable, False)
-            strCompletedBatchCardStatuses &= ", " & clsParamVar.GetID(typConnection, "BATCH_CARD_STATUS", eBatchCardStatuses.CANCELLED, ReturnTypes.ParameterVariable, False)
+            strCompletedBatchCardStatuses &= clsParamVar.GetID(typConnection, "BATCH_CARD_STATUS", eBatchCardStatus.Completed, ReturnTypes.NumField1, False)
+            strCompletedBatchCardStatuses &= ", " & clsParamVar.GetID(typConnection, "BATCH_CARD_STATUS", eBatchCardStatus.Cancelled, ReturnTypes.NumField1, False)
             ' Released, completed and cancelled cards are excluded; every other status counts as
             ' open.
             strSql = "SELECT ID, BatchNumber FROM [VALLATRO_BatchCard] WHERE [StatusID] NOT IN (" & strCompletedBatchCardStatuses & ")"
@@ -347,7 +347,7 @@ Partial Public Class clsProduct
                 End Select
             End If
             ' An unknown interval leaves the use-by date equal to the manufacturing date.
-            Select Case clsParamVar.GetEnum(typConnection, "INTERVAL", intShelfLifeIntervalID, ReturnTypes.ParameterVariable, False)
+            Select Case clsParamVar.GetEnum(typConnection, "INTERVAL", intShelfLifeIntervalID, ReturnTypes.NumField1, False)
                 Case eDateIntervals.DAY
                     dteUseBy = dteMfgDate.AddDays(intShelfLifeInterval)
                 Case eDateIntervals.MONTH

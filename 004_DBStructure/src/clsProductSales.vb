@@ -66,7 +66,7 @@ Public Class clsProductSales
             strSQL &= " SET @FinancialStatusID_Invoiced = " & clsSalesOrderFinancialStatusVariables.GetStatusID(eSalesOrdFinancialStatus.IsInvoiced, typConnection)
             ' These IDs are looked up in Param when the query runs. If no row matches, the
             ' variable stays NULL and no invoice matches.
-            strSQL &= " SET @SalesOrderRunType = (SELECT ID FROM Param WHERE Param = 'INVOICE_RUN_TYPE' AND NumField1 = " & LANTAVIA.Enums.Invoice_RunType.SalesOrders & ") "
+            strSQL &= " SET @SalesOrderRunType = (SELECT ID FROM Param WHERE Param = 'INVOICE_RUN_TYPE' AND NumField1 = " & eInvoiceRunType.SalesOrder & ") "
             strSQL &= " SET @CancelInvStatusID = (SELECT ID FROM Param WHERE Param = 'INVOICE_STATUS' AND NumField1 = " & LANTAVIA.Enums.EnumFMSInvoiceHeaderStatus.Cancelled & ") "
 
             strSQL &= " SELECT "

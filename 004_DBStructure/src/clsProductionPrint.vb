@@ -996,7 +996,7 @@ Public Class clsProductionPrint
                     ' reporting date. When no period contains it, FirstOrDefault gives 0. Val
                     ' returns 0 for text that does not start with a number, which gives zero
                     ' overhead.
-                    Dim monthlyOverhead As Decimal = Val(clsParamVar.GetValue(typConnection, "OVERHEAD_BY_PERIOD", ReturnTypes.ID, periodID, ReturnTypes.Numeric, _iLineCounter = 0, False).ToString)
+                    Dim monthlyOverhead As Decimal = Val(clsParamVar.GetValue(typConnection, "OVERHEAD_BY_PERIOD", ReturnTypes.ID, periodID, ReturnTypes.NumField1, _iLineCounter = 0, False).ToString)
 
                     'Found the monthly overhead - now need actual working days
                     If allDaysWithLabour.Count > 0 Then

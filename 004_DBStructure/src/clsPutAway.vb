@@ -120,7 +120,7 @@ Public Class clsPutAway
             End If
             ' This test does not check UpdateWMS_PutAway, so the completion event call is made
             ' even after a failed step, before the commit or rollback.
-            If typWMS_PutAway.StatusID = clsParamVar.GetID(typConnection, "PUT_AWAY_STATUS", ePutawayStatus.Complete, ReturnTypes.PrimaryKey, False) Then
+            If typWMS_PutAway.StatusID = clsParamVar.GetID(typConnection, "PUT_AWAY_STATUS", ePutawayStatus.Complete, ReturnTypes.NumField1, False) Then
                 clsEvent.CreatePutawayEvent(eEventType.PUTAWAY_COMPLETED, typWMS_PutAway.ID, Guid.NewGuid, typConnection, True)
 
             End If
@@ -271,7 +271,7 @@ Public Class clsPutAway
             End Select
             Dim sProgress As String = ""
             ' Any result other than False_, including an error, counts as locked.
-            If clsRecordLock.CheckLock(CLng(typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", SearchParam_Types.Prompt, CStr(RecordLockType.PutAway))), lPutAwayID, False, typConnection, sSerialBatch, sProgress) <> TrueFalseErrorType.False_ Then
+            If clsRecordLock.CheckLock(CLng(typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", SearchParam_Types.Prompt, CStr(eRecordLockType.PutAway))), lPutAwayID, False, typConnection, sSerialBatch, sProgress) <> TrueFalseErrorType.False_ Then
                 typConnection.chlHandler.MLMsg_Handler("stdRecordLocked", MsgBoxStyle.Exclamation, sSerialBatch)
                 Return False
 
@@ -302,7 +302,7 @@ Public Class clsPutAway
     Public Shared Function UnAssignPutaway(ByVal lPutAwayID As Long, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars) As Boolean
         Try
             Dim sSQL As String = ""
-            sSQL = $" UPDATE WMS_PutAway SET AssignedToID = 0, LastUpdated = GetDate(), StatusID = {clsParamVar.GetID(typConnection, "PUT_AWAY_STATUS", ePutawayStatus.NotStarted, ReturnTypes.PrimaryKey, False)} WHERE ID = " & CStr(lPutAwayID)
+            sSQL = $" UPDATE WMS_PutAway SET AssignedToID = 0, LastUpdated = GetDate(), StatusID = {clsParamVar.GetID(typConnection, "PUT_AWAY_STATUS", ePutawayStatus.NotStarted, ReturnTypes.NumField1, False)} WHERE ID = " & CStr(lPutAwayID)
             UnAssignPutaway = typConnection.dbcConnector.ExecSQL(sSQL)
 
         Catch ex As Exception

@@ -15,7 +15,7 @@ Public Class clsRoutingOperationTypeVar
         End Try
     End Sub
 
-    Public Shared Function GetValue(eStatus As eRoutingOperationType, typConnection As IConnectionVars, Optional eField As LANTAVIA.Enums.ReturnTypes = LANTAVIA.Enums.ReturnTypes.__CODE_NUM) As String
+    Public Shared Function GetValue(eStatus As eRoutingOperationType, typConnection As IConnectionVars, Optional eField As LANTAVIA.Enums.ReturnTypes = LANTAVIA.Enums.ReturnTypes.Code) As String
         Dim sResult As String = ""
 
         Try

@@ -281,4 +281,44 @@ Partial Public Class clsSalesOrder
         ' or an empty string.
         Return strSQLAns
     End Function
+
+    ''' <summary>
+    ''' Looks up a sales order by its order number for the advanced text boxes (iGetDetails). A Code or Description search
+    ''' that matches more than one row fills nothing and returns False.
+    ''' </summary>
+    Public Function GetDetails(ByRef lID As Long, ByRef sCode As String, ByRef sDescription As String,
+                               ByVal sSearch1 As String, ByVal sSearch2 As String, ByVal eSearch As AdvancedTextBox.eSearchField,
+                               ByVal chlHandler As CentralHandlerLibrary.Handler) As Boolean Implements AdvancedTextBox.iGetDetails.GetDetails
+        Try
+            Dim strSQLStatement As String = " SELECT "
+            If eSearch <> AdvancedTextBox.eSearchField.ID Then strSQLStatement += " TOP 2 "
+            strSQLStatement += " [SalesOrder].[ID], [SalesOrder].[OrderNo] AS [Code], [SalesOrder].[OrderNo] AS [Description] FROM [SalesOrder] "
+            If eSearch = AdvancedTextBox.eSearchField.ID Then
+                strSQLStatement += " WHERE [SalesOrder].[ID] = " & lID
+            ElseIf eSearch = AdvancedTextBox.eSearchField.Code Then
+                strSQLStatement += " WHERE [SalesOrder].[OrderNo] = " & chlHandler.DatabaseObject.Str2SQL(sCode)
+            ElseIf eSearch = AdvancedTextBox.eSearchField.Description Then
+                strSQLStatement += " WHERE [SalesOrder].[OrderNo] = " & chlHandler.DatabaseObject.Str2SQL(sDescription)
+            Else
+                Return False
+            End If
+            Dim dtsDetails As DataSet = chlHandler.DatabaseObject.GetDataSet(strSQLStatement)
+            Select Case chlHandler.DatabaseObject.DatasetIsEmpty(dtsDetails)
+                Case TrueFalseErrorType.ErrorOccurred
+                    chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, chlHandler.DatabaseObject.GetErrorException, MsgBoxStyle.Critical)
+                    Return False
+                Case TrueFalseErrorType.True
+                    Return False
+                Case TrueFalseErrorType.False
+                    If dtsDetails.Tables(0).Rows.Count > 1 Then Return False
+                    lID = CType(dtsDetails.Tables(0).Rows(0).Item("ID"), Long)
+                    sCode = dtsDetails.Tables(0).Rows(0).Item("Code").ToString
+                    sDescription = dtsDetails.Tables(0).Rows(0).Item("Description").ToString
+                    Return True
+            End Select
+        Catch ex As Exception
+            chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return False
+    End Function
 End Class

@@ -50,7 +50,7 @@ Partial Public Class clsSalesOrder
             ' This rejects the order when its financial status equals the ID held by the
             ' SALES_ORDER_FINANCIAL_STATUS parameter. Because of the check above, that also means
             ' the lStatusID passed in.
-            If typSalesOrder.FinancialStatusID = clsParamVar.GetID(typConnection, "SALES_ORDER_FINANCIAL_STATUS", LANTAVIA.Enums.SearchParam_Types.SPT_PARAMVAR, LANTAVIA.Enums.ReturnTypes.RT_EnumValue, False) Then
+            If typSalesOrder.FinancialStatusID = clsParamVar.GetID(typConnection, "SALES_ORDER_FINANCIAL_STATUS", LANTAVIA.Enums.SearchParam_Types.SPT_PARAMVAR, LANTAVIA.Enums.ReturnTypes.NumField1, False) Then
                 typConnection.chlHandler.MLMsg_Handler("ReverseSalesOrder_4", MsgBoxStyle.Exclamation,
                                                        typSalesOrder.OrderNo & "-" & typSalesOrder.BackOrderNo)
                 Return False
@@ -89,7 +89,7 @@ Partial Public Class clsSalesOrder
             End If
 
             'Some statuses we need stock pushed in to WMS
-            Select Case clsParamVar.GetEnum(typConnection, "SALES_ORDER_PHYSICAL_STATUS", typSalesOrder.OperationalStatusID, LANTAVIA.Enums.ReturnTypes.RT_EnumValue, False)
+            Select Case clsParamVar.GetEnum(typConnection, "SALES_ORDER_PHYSICAL_STATUS", typSalesOrder.OperationalStatusID, LANTAVIA.Enums.ReturnTypes.NumField1, False)
                 ' Only these statuses can have pushed stock into WMS. All four conditions must
                 ' hold: the product link preference is Yes, the status is one of these, the
                 ' destination area is the WMS warehouse area, and a principal exists for the
@@ -116,7 +116,7 @@ Partial Public Class clsSalesOrder
             'check to see if the associated purchase order has been received
             If typRelatedPurchaseOrder IsNot Nothing AndAlso typRelatedPurchaseOrder.ID > 0 Then
                 ' The purchase order checks apply only once its goods have been received.
-                If clsParamVar.GetEnum(typConnection, "PURCHASE_ORDER_STATUS", typRelatedPurchaseOrder.StatusID, LANTAVIA.Enums.ReturnTypes.RT_EnumValue, False) =
+                If clsParamVar.GetEnum(typConnection, "PURCHASE_ORDER_STATUS", typRelatedPurchaseOrder.StatusID, LANTAVIA.Enums.ReturnTypes.NumField1, False) =
                         eOrderStatus.GOODS_RECEIVED Then
                     'the purchase order has been recieved
                     Dim strContext As String = ""
@@ -301,7 +301,7 @@ Partial Public Class clsSalesOrder
                 ' Without a bin, packages created after despatch are removed. Their package
                 ' numbers are freed first because that update finds them through WMS_Package.
                 ' Their lines are deleted before the packages themselves.
-                strSQL = " UPDATE WMS_PackageNumber SET StatusID = " & clsPackageNumberStatusVar.GetValue(ePackageNumberStatus.FREE, typConnection, LANTAVIA.Enums.ReturnTypes.RT_ID) & vbNewLine
+                strSQL = " UPDATE WMS_PackageNumber SET StatusID = " & clsPackageNumberStatusVar.GetValue(ePackageNumberStatus.FREE, typConnection, LANTAVIA.Enums.ReturnTypes.ID) & vbNewLine
                 strSQL &= ", PackageID = 0 " & vbNewLine
                 strSQL &= " FROM WMS_Package " & vbNewLine
                 strSQL &= " INNER JOIN SalesOrderPackage ON SalesOrderPackage.PackageID = WMS_Package.ID " & vbNewLine

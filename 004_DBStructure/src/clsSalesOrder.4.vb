@@ -213,9 +213,9 @@ Partial Public Class clsSalesOrder
                 sSQL = "SELECT SalesOrderLine.ID FROM SalesOrderLine "
                 sSQL &= " INNER JOIN Product ON Product.ID = SalesOrderLine.ProductID "
                 sSQL &= " INNER JOIN Param AS P_Trace ON P_Trace.ID = Product.TraceabilityID "
-                sSQL &= " WHERE (P_Trace.NumField1 = " & clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.SQLValue)
-                sSQL &= " OR P_Trace.NumField2 = " & clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.SQLValue)
-                sSQL &= " OR P_Trace.NumField3 = " & clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.SQLValue) & ")"
+                sSQL &= " WHERE (P_Trace.NumField1 = " & clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.ID)
+                sSQL &= " OR P_Trace.NumField2 = " & clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.ID)
+                sSQL &= " OR P_Trace.NumField3 = " & clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.ID) & ")"
                 sSQL &= " AND SalesOrderLine.SalesOrderID = " & lSalesOrderID
                 dsLock = typConnection.dbcConnector.GetDataSet(sSQL)
 

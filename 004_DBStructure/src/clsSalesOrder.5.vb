@@ -3,7 +3,7 @@ Imports System.Text
 Imports System.Windows.Forms
 
 Partial Public Class clsSalesOrder
-    Inherits AdvancedTextBox.iGetDetails
+    Implements AdvancedTextBox.iGetDetails
 
     ''' <summary>
     ''' Raised once per order handled by the bulk methods.
@@ -13,6 +13,8 @@ Partial Public Class clsSalesOrder
     ''' Raised with the dictionary of invoice IDs to print.
     ''' </summary>
     Public Event PrintingStarted As PrintingStartedEventHandler
+    Public Delegate Sub OrderUpdatedEventHandler(sender As Object, e As EventArgs)
+    Public Delegate Sub PrintingStartedEventHandler(sender As Object, dPrintOrders As Dictionary(Of Long, String))
 
     ''' <summary>
     ''' Builds SQL listing, for each batch line of the order with a shipped quantity, what is still
@@ -105,7 +107,7 @@ Partial Public Class clsSalesOrder
     Public Shared Sub UnlockSalesOrder(ByVal lSalesOrderID As Long, ByVal typConnection As IConnectionVars)
         Try
             If _lLockTypeID = 0 Then
-                _lLockTypeID = typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", LANTAVIA.Enums.SearchParam_Types.XML, 91, LANTAVIA.Enums.SearchParam_SortByTypes.Numfield1)
+                _lLockTypeID = typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", LANTAVIA.Enums.SearchParam_Types.XML, 91, LANTAVIA.Enums.SearchParam_SortByTypes.NumField1)
             End If
 
             clsRecordLock.UnLockRecord(_lLockTypeID, lSalesOrderID, typConnection)
@@ -158,7 +160,7 @@ Partial Public Class clsSalesOrder
             strSQL &= " LEFT JOIN Param ON Param.ID = SO.OperationalStatusID "
             ' The filter is on Param, so rows whose status has no Param row drop out despite the
             ' LEFT JOIN. Only statuses up to Dispatched remain.
-            strSQL &= " WHERE Param.Numfield1 <= " & CInt(LANTAVIA.Enums.SalesOrderOperationalStatus_Types.Dispatched)
+            strSQL &= " WHERE Param.Numfield1 <= " & CInt(eSalesOrdPhysicalStatus.Despatched)
             typRet = clsSalesOrder.Populate_SalesOrder(typConnection.dbcConnector.GetDataSet(strSQL), typConnection, 0)
 
             With typRet
@@ -211,7 +213,7 @@ Partial Public Class clsSalesOrder
             Dim lLockTypeID As Long
             Dim strExecuteby As String = ""
             ' Unlike the shared cache, the lock type is looked up on every call here.
-            lLockTypeID = typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", LANTAVIA.Enums.SearchParam_Types.XML, 91, LANTAVIA.Enums.SearchParam_SortByTypes.Numfield1)
+            lLockTypeID = typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", LANTAVIA.Enums.SearchParam_Types.XML, 91, LANTAVIA.Enums.SearchParam_SortByTypes.NumField1)
             For Each lID In dicSalesOrders.Keys
                 ' Any result other than FALSE_, including an error, counts as locked.
                 If clsRecordLock.CheckLock(lLockTypeID, lID, False, typConnection, strExecuteby, "", 0) <> LANTAVIA.Enums.TrueFalseErrorType.FALSE_ Then
@@ -297,7 +299,7 @@ Partial Public Class clsSalesOrder
 
             'get the locktypeid for SalesOrder
             If _lLockTypeID = 0 Then
-                _lLockTypeID = CLng(Val(typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", LANTAVIA.Enums.SearchParam_Types.XML, 91, LANTAVIA.Enums.SearchParam_SortByTypes.Numfield1).ToString))
+                _lLockTypeID = CLng(Val(typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", LANTAVIA.Enums.SearchParam_Types.XML, 91, LANTAVIA.Enums.SearchParam_SortByTypes.NumField1).ToString))
             End If
             ' The caller's cache is cleared so it holds only orders updated in this call.
             dicSalesOrderCache.Clear()
@@ -311,10 +313,10 @@ Partial Public Class clsSalesOrder
                 'check status, and update if picked or dispatched
                 Select Case clsParamVar.GetEnum(typConnection, "SALES_ORDER_PHYSICAL_STATUS",
                                                 typSalesOrder.OperationalStatusID,
-                                                LANTAVIA.Enums.ReturnTypes.Numfield1, False)
+                                                LANTAVIA.Enums.ReturnTypes.NumField1, False)
                     ' Only picked or dispatched orders are updated. Every other status is reported
                     ' and excluded.
-                    Case LANTAVIA.Enums.SalesOrderOperationalStatus_Types.Picked, LANTAVIA.Enums.SalesOrderOperationalStatus_Types.Dispatched
+                    Case eSalesOrdPhysicalStatus.Picked, eSalesOrdPhysicalStatus.Despatched
                         ' As in CheckSalesOrderLocks, an error result is treated as locked, and
                         ' the order is excluded.
                         If clsRecordLock.CheckLock(_lLockTypeID, lID, False, typConnection, strExecuteBy, "", 0) <> LANTAVIA.Enums.TrueFalseErrorType.FALSE_ Then
@@ -322,7 +324,7 @@ Partial Public Class clsSalesOrder
                             lstExclude.Add(lID)
                         Else
                             'Set status and date
-                            typSalesOrder.OperationalStatusID = clsParamVar.GetID(typConnection, "SALES_ORDER_PHYSICAL_STATUS", LANTAVIA.Enums.SalesOrderOperationalStatus_Types.Invoiced, LANTAVIA.Enums.ReturnTypes.Numfield1, False)
+                            typSalesOrder.OperationalStatusID = clsParamVar.GetID(typConnection, "SALES_ORDER_PHYSICAL_STATUS", eSalesOrdPhysicalStatus.Invoiced, LANTAVIA.Enums.ReturnTypes.NumField1, False)
                             typSalesOrder.DespatchDate = Today
                             SetCreateBackOrderFlag(typSalesOrder, typConnection)
                             eRet = clsSalesOrder.UpdateSalesOrder(typSalesOrder, True, False, False, bAllowNegative, typConnection, False, False, Nothing, Nothing, False)
@@ -335,13 +337,13 @@ Partial Public Class clsSalesOrder
                             typSalesOrder.LastUpdated = GetSalesOrderLastUpdated(lID, typConnection)
                             dicSalesOrderCache.Add(lID, typSalesOrder)
                         End If
-                    Case LANTAVIA.Enums.SalesOrderOperationalStatus_Types.Invoiced
+                    Case eSalesOrdPhysicalStatus.Invoiced
                         strMsg.AppendLine(typConnection.chlHandler.GetMLMessage("clsSalesOrder_15", {dicSalesOrders(lID)}))
                         lstExclude.Add(lID)
-                    Case LANTAVIA.Enums.SalesOrderOperationalStatus_Types.Entering, LANTAVIA.Enums.SalesOrderOperationalStatus_Types.Authorised
+                    Case eSalesOrdPhysicalStatus.Entered, eSalesOrdPhysicalStatus.Authorised
                         strMsg.AppendLine(typConnection.chlHandler.GetMLMessage("clsSalesOrder_16", {dicSalesOrders(lID)}))
                         lstExclude.Add(lID)
-                    Case LANTAVIA.Enums.SalesOrderOperationalStatus_Types.Purchasing
+                    Case eSalesOrdPhysicalStatus.Purchasing
                         strMsg.AppendLine(typConnection.chlHandler.GetMLMessage("clsSalesOrder_17", {dicSalesOrders(lID)}))
                         lstExclude.Add(lID)
                     Case Else
@@ -414,7 +416,7 @@ Partial Public Class clsSalesOrder
             Dim lstExclude As New List(Of Long)
             Dim dicDespatchPackage As New Dictionary(Of Long, Long)
             Dim lstEmailOrder As New List(Of Long)
-            Dim lExportMailingTypeEmail As Long = clsParamVar.GetID(typConnection, "EXPORT_MAILING_TYPE", LANTAVIA.Enums.ExportMailingType_Types.Email, LANTAVIA.Enums.ReturnTypes.Numfield1, False)
+            Dim lExportMailingTypeEmail As Long = clsParamVar.GetID(typConnection, "EXPORT_MAILING_TYPE", EnumEmailAndExportType.Email, LANTAVIA.Enums.ReturnTypes.NumField1, False)
 
             If dicSalesOrderCache Is Nothing Then
                 dicSalesOrderCache = New Dictionary(Of Long, LANTAVIA.Entities.cls_SalesOrder)
@@ -440,7 +442,7 @@ Partial Public Class clsSalesOrder
 
                 ' Only orders whose financial status is still Entering are invoiced. All others
                 ' are dropped from dicOrders.
-                If typSalesOrder.FinancialStatusID = clsParamVar.GetID(typConnection, "SALES_ORDER_FINANCIAL_STATUS", LANTAVIA.Enums.SalesOrderFinancialStatus_Types.Entering, LANTAVIA.Enums.ReturnTypes.Numfield1, False) Then
+                If typSalesOrder.FinancialStatusID = clsParamVar.GetID(typConnection, "SALES_ORDER_FINANCIAL_STATUS", eSalesOrdFinancialStatus.Entered, LANTAVIA.Enums.ReturnTypes.NumField1, False) Then
                     'uncommitted
                     typSalesOrder.InvoiceDate = Today
                     ' A failed update returns at once. Earlier orders stay invoiced, exclusions
@@ -453,7 +455,7 @@ Partial Public Class clsSalesOrder
                             ' The delivery method comes only from the customer's comms details for
                             ' the e-mail export mailing type.
                             Dim typDebtorCommsDetail As LANTAVIA.Entities.cls_DebtorCommsDetails = clsDebtorCommsDetails.GetDebtorCommsDetailsForInvoice(" Where DebtorID = " & typSalesOrder.CustomerID & " and ExportMailingtypeID = " & lExportMailingTypeEmail, typConnection)
-                            Dim lDeliveryMethodID As Integer = clsParamVar.GetEnum(typConnection, "INVOICE_METHOD", typDebtorCommsDetail.DeliveryMethodID, LANTAVIA.Enums.ReturnTypes.Numfield1, False)
+                            Dim lDeliveryMethodID As Integer = clsParamVar.GetEnum(typConnection, "INVOICE_METHOD", typDebtorCommsDetail.DeliveryMethodID, LANTAVIA.Enums.ReturnTypes.NumField1, False)
                             Select Case lDeliveryMethodID
                                 Case LANTAVIA.Enums.InvoiceMethodType.PrintOnlyStatements
                                     'if statements, print order but don't email

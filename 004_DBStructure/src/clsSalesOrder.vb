@@ -409,7 +409,7 @@ Partial Public Class clsSalesOrder
                         ' Tax rates are cached per TaxID in the shared table, and a cached rate is
                         ' reused without asking the parameters again.
                         If _hstTaxRates(.TaxID) Is Nothing Then
-                            decTaxRate = typConnection.prmParameters.GetParamID("TAX", SearchParam_Types.ID_CODE_FIELDS, .TaxID, SearchParam_SortByTypes.VALUE)
+                            decTaxRate = typConnection.prmParameters.GetParamID("TAX", SearchParam_Types.ID_CODE_FIELDS, .TaxID, SearchParam_SortByTypes.NumField1)
                             _hstTaxRates(.TaxID) = decTaxRate
                         Else
                             decTaxRate = _hstTaxRates(.TaxID)
@@ -486,7 +486,7 @@ Partial Public Class clsSalesOrder
             End If
             Dim decTaxRate As Decimal
             If _hstTaxRates(typLine.TaxID) Is Nothing Then
-                decTaxRate = typConnection.prmParameters.GetParamID("TAX", SearchParam_Types.ID_CODE_FIELDS, typLine.TaxID, SearchParam_SortByTypes.VALUE)
+                decTaxRate = typConnection.prmParameters.GetParamID("TAX", SearchParam_Types.ID_CODE_FIELDS, typLine.TaxID, SearchParam_SortByTypes.NumField1)
                 _hstTaxRates(typLine.TaxID) = decTaxRate
             Else
                 decTaxRate = _hstTaxRates(typLine.TaxID)

@@ -24,7 +24,7 @@ Public Class clsSalesOrderAutoDespatch
 
 
             'Is SO Already Despatched
-            If typSalesOrder.OperationalStatusID = clsParamVar.GetID(typConnection, "SALES_ORDER_PHYSICAL_STATUS", eSalesOrdPhysicalStatus.eORDER_DESPATCHED, ReturnTypes.eInternal, False) Then
+            If typSalesOrder.OperationalStatusID = clsParamVar.GetID(typConnection, "SALES_ORDER_PHYSICAL_STATUS", eSalesOrdPhysicalStatus.eORDER_DESPATCHED, ReturnTypes.NumField1, False) Then
                 ' An order that is already despatched returns True without touching locks or
                 ' bWasAbletoPick.
                 Return True
@@ -42,7 +42,7 @@ Public Class clsSalesOrderAutoDespatch
                 'If ok to override record lock then remove the record lock 
                 If bRemoveRecordlocks = True Then
                     ' This removes the sales-order lock for this order whoever holds it.
-                    sSQL = "DELETE FROM RecordLock WHERE RefTypeID = " & clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", eRecordLockType.eSALES_ORDER, ReturnTypes.eInternal, False)
+                    sSQL = "DELETE FROM RecordLock WHERE RefTypeID = " & clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", eRecordLockType.eSALES_ORDER, ReturnTypes.NumField1, False)
                     sSQL = sSQL & " AND ReferenceID = " & lSalesOrderID
                     typConnection.dbcConnector.ExecSQL(sSQL)
                 Else
@@ -63,7 +63,7 @@ Public Class clsSalesOrderAutoDespatch
                     bWasAbletoPick = True
                     ' This overrides the AWAITING_DESPATCH status that AutoGeneratePick just
                     ' set.
-                    typSalesOrder.OperationalStatusID = clsParamVar.GetID(typConnection, "SALES_ORDER_PHYSICAL_STATUS", eSalesOrdPhysicalStatus.eORDER_DESPATCHED, ReturnTypes.eInternal, False)
+                    typSalesOrder.OperationalStatusID = clsParamVar.GetID(typConnection, "SALES_ORDER_PHYSICAL_STATUS", eSalesOrdPhysicalStatus.eORDER_DESPATCHED, ReturnTypes.NumField1, False)
                     typSalesOrder.DespatchDate = Now
                     Return clsSalesOrder.UpdateSalesOrder(typSalesOrder, True, False, False, bAllowNegative, typConnection, False, False, Nothing, Nothing, False)
                 End If
@@ -96,7 +96,7 @@ Public Class clsSalesOrderAutoDespatch
 
 
             'Is SO Already Despatched
-            If typSalesOrder.OperationalStatusID = clsParamVar.GetID(typConnection, "SALES_ORDER_PHYSICAL_STATUS", eSalesOrdPhysicalStatus.eORDER_DESPATCHED, ReturnTypes.eInternal, False) Then
+            If typSalesOrder.OperationalStatusID = clsParamVar.GetID(typConnection, "SALES_ORDER_PHYSICAL_STATUS", eSalesOrdPhysicalStatus.eORDER_DESPATCHED, ReturnTypes.NumField1, False) Then
                 Return True
             Else
                 'Get The Preference for whether we have to stop when NEGATIVES happen
@@ -108,7 +108,7 @@ Public Class clsSalesOrderAutoDespatch
 
                 'If ok to override record lock then remove the record lock 
                 If bRemoveRecordlocks = True Then
-                    sSQL = "DELETE FROM RecordLock WHERE RefTypeID = " & clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", eRecordLockType.eSALES_ORDER, ReturnTypes.eInternal, False)
+                    sSQL = "DELETE FROM RecordLock WHERE RefTypeID = " & clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", eRecordLockType.eSALES_ORDER, ReturnTypes.NumField1, False)
                     sSQL = sSQL & " AND ReferenceID = " & typPurchaseOrder.SalesOrderID
                     typConnection.dbcConnector.ExecSQL(sSQL)
                 Else
@@ -123,7 +123,7 @@ Public Class clsSalesOrderAutoDespatch
                 'Auto Generate the PICK for the Sales Order
                 If AutoGeneratePick_FromPurchaseOrder(typSalesOrder, typPurchaseOrder, False, typConnection) = True Then
                     bWasAbletoPick = True
-                    typSalesOrder.OperationalStatusID = clsParamVar.GetID(typConnection, "SALES_ORDER_PHYSICAL_STATUS", eSalesOrdPhysicalStatus.eORDER_DESPATCHED, ReturnTypes.eInternal, False)
+                    typSalesOrder.OperationalStatusID = clsParamVar.GetID(typConnection, "SALES_ORDER_PHYSICAL_STATUS", eSalesOrdPhysicalStatus.eORDER_DESPATCHED, ReturnTypes.NumField1, False)
                     typSalesOrder.DespatchDate = Now
 
                     Return clsSalesOrder.UpdateSalesOrder(typSalesOrder, True, False, False, bAllowNegative, typConnection, False, True, Nothing, Nothing, False)
@@ -163,7 +163,7 @@ Public Class clsSalesOrderAutoDespatch
                 _typClientPref_WMSDefault = New clsDefaultValueVar(typConnection, "WMS_GEN_DEFAULTS")
             End If
 
-            If CLng(Val(_typClientPref_WMSDefault.GetValue("ALLOW_NEGATIVE", EnumReturnValue.eValue))) = clsYesNoVar.GetValue(typConnection, YesNoType.eYES, ReturnTypes.eValue) Then
+            If CLng(Val(_typClientPref_WMSDefault.GetValue("ALLOW_NEGATIVE", EnumReturnValue.eValue))) = clsYesNoVar.GetValue(typConnection, YesNoType.eYES, ReturnTypes.ID) Then
                 'we can allow negatives
                 bNegativesOK = True
             Else
@@ -1116,7 +1116,7 @@ Public Class clsSalesOrderAutoDespatch
                 typBatchDetail.SerialBatchID = CLng(.Item("ProdWHBatchID"))
                 typBatchDetail.GradeID = .Item("GradeID")
                 If .Item("GradeID") > 0 Then
-                    typBatchDetail._GradeCode = typConnection.prmParameters.GetParamID("PRODUCT_GRADE", SearchParam_Types.eExact, .Item("GradeID"), SearchParam_SortByTypes.eCODE)
+                    typBatchDetail._GradeCode = typConnection.prmParameters.GetParamID("PRODUCT_GRADE", SearchParam_Types.eExact, .Item("GradeID"), SearchParam_SortByTypes.Code)
 
                 End If
 

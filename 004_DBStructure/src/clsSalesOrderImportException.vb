@@ -315,7 +315,7 @@ Public Class clsSalesOrderImportException
             Dim dtsDataset As DataSet
             ' The type ID comes from a parameter value. Val turns a missing or non-numeric value
             ' into 0, so the query then matches type ID 0.
-            Dim lExceptionTypeID As Long = Val(clsParamVar.GetValue(typConnection, "CUSTOMER_ORDER_IMPORT_EXCEPTION_TYPE", Enums.ReturnTypes.THIS_COMPANY_ID, "RECEIVER_ADDRESS_EXCEPTION", Enums.ReturnTypes.RETURN_STRING, False, False))
+            Dim lExceptionTypeID As Long = Val(clsParamVar.GetValue(typConnection, "CUSTOMER_ORDER_IMPORT_EXCEPTION_TYPE", Enums.ReturnTypes.Code, "RECEIVER_ADDRESS_EXCEPTION", Enums.ReturnTypes.ID, False, False))
             sSQL = "SELECT TOP 1 ID FROM CustomerOrderImportExceptions "
             sSQL &= " WHERE CustomerOrderID = " & lCustomerOrderID
             sSQL &= " AND CustomerOrderImportExceptionTypeID = " & lExceptionTypeID

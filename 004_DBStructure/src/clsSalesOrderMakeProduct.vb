@@ -79,7 +79,7 @@ Public Class clsSalesOrderMakeProduct
 
             ' Prompting happens only when the PROMPT_MAKE_JOB default holds the same value as Yes.
             ' Any other setting skips the whole process.
-            If Val(typDefaultValueVars.GetValue("PROMPT_MAKE_JOB", EnumReturnValue.intValue)) <> Val(clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.ReturnValue)) Then
+            If Val(typDefaultValueVars.GetValue("PROMPT_MAKE_JOB", EnumReturnValue.intValue)) <> Val(clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.ID)) Then
                 Return False
             End If
 
@@ -700,7 +700,7 @@ Public Class clsSalesOrderMakeProduct
             Dim dvDetails As DataView
             Dim lStatusID As Long
 
-            lStatusID = clsParamVar.GetID(typConnection, "MASTER_BATCH_STATUS", -1, ReturnTypes.ReturnID, False)
+            lStatusID = clsParamVar.GetID(typConnection, "MASTER_BATCH_STATUS", -1, ReturnTypes.ID, False)
 
             ' Reset before the query so values from an earlier lookup on the same record never
             ' carry over. MFGJobID is zeroed because this record now describes a batch, not a job.
@@ -758,7 +758,7 @@ Public Class clsSalesOrderMakeProduct
             Dim dvDetails As DataView
             Dim lStatusID As Long
 
-            lStatusID = clsParamVar.GetID(typConnection, "MFG_JOB_STATUS", -1, ReturnTypes.ReturnID, False)
+            lStatusID = clsParamVar.GetID(typConnection, "MFG_JOB_STATUS", -1, ReturnTypes.ID, False)
 
             ' Reset before the query so values from an earlier lookup never carry over.
             ' MasterBatchID is zeroed because this record now describes a job, not a batch.

@@ -83,39 +83,39 @@ Public Class clsSalesOrderPhysicalStatusVariables
                     Select Case eReturnField
                         ' ToString turns a DBNull column into "", so a null field and a
                         ' missing status look the same to the caller.
-                        Case ReturnTypes.DescriptionOnly
+                        Case ReturnTypes.Description
                             GetStatus = .Item(0)("Description").ToString
-                        Case ReturnTypes.IDOnly
+                        Case ReturnTypes.ID
                             GetStatus = .Item(0)("ID").ToString
-                        Case ReturnTypes.NumField1Only
+                        Case ReturnTypes.NumField1
                             GetStatus = .Item(0)("NumField1").ToString
-                        Case ReturnTypes.NumField2Only
+                        Case ReturnTypes.NumField2
                             GetStatus = .Item(0)("NumField2").ToString
-                        Case ReturnTypes.NumField3Only
+                        Case ReturnTypes.NumField3
                             GetStatus = .Item(0)("NumField3").ToString
-                        Case ReturnTypes.NumField4Only
+                        Case ReturnTypes.NumField4
                             GetStatus = .Item(0)("NumField4").ToString
-                        Case ReturnTypes.NumField5Only
+                        Case ReturnTypes.NumField5
                             GetStatus = .Item(0)("NumField5").ToString
-                        Case ReturnTypes.FlagField1Only
+                        Case ReturnTypes.FlagField1
                             GetStatus = .Item(0)("FlagField1").ToString
-                        Case ReturnTypes.FlagField2Only
+                        Case ReturnTypes.FlagField2
                             GetStatus = .Item(0)("FlagField2").ToString
-                        Case ReturnTypes.FlagField3Only
+                        Case ReturnTypes.FlagField3
                             GetStatus = .Item(0)("FlagField3").ToString
-                        Case ReturnTypes.FlagField4Only
+                        Case ReturnTypes.FlagField4
                             GetStatus = .Item(0)("FlagField4").ToString
-                        Case ReturnTypes.FlagField5Only
+                        Case ReturnTypes.FlagField5
                             GetStatus = .Item(0)("FlagField5").ToString
-                        Case ReturnTypes.TextField1Only
+                        Case ReturnTypes.TextField1
                             GetStatus = .Item(0)("TextField1").ToString
-                        Case ReturnTypes.TextField2Only
+                        Case ReturnTypes.TextField2
                             GetStatus = .Item(0)("TextField2").ToString
-                        Case ReturnTypes.TextField3Only
+                        Case ReturnTypes.TextField3
                             GetStatus = .Item(0)("TextField3").ToString
-                        Case ReturnTypes.TextField4Only
+                        Case ReturnTypes.TextField4
                             GetStatus = .Item(0)("TextField4").ToString
-                        Case ReturnTypes.TextField5Only
+                        Case ReturnTypes.TextField5
                             GetStatus = .Item(0)("TextField5").ToString
                         ' Any other ReturnTypes value leaves the result as "".
                         Case Else

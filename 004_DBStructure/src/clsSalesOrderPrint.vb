@@ -406,7 +406,7 @@ Public Class clsSalesOrderPrint
                     bLoadRequired = True
                 Else
                     _lAltFieldID = lAltFieldID
-                    _typAltFormatLink = _typConnection.prmParameters.GetParamClass("ALT_SO_INVOICE_FORMAT_LINK", SearchParam_SortByTypes.Parm_Numfield_1, lAltFieldID)
+                    _typAltFormatLink = _typConnection.prmParameters.GetParamClass("ALT_SO_INVOICE_FORMAT_LINK", SearchParam_SortByTypes.NumField1, lAltFieldID)
                 End If
 
                 If _typAltFormatLink.ID = 0 Then
@@ -584,7 +584,7 @@ Public Class clsSalesOrderPrint
 
             ' This ID is compared with Type_InvCred to choose credit note titles and labels.
             If _lCreditNoteTypeID = 0 Then
-                _lCreditNoteTypeID = Val(_typConnection.prmParameters.GetParamID("INVOICE_RECORD_TYPE", SearchParam_Types.Parm_Numfield_1, InvoiceRecordTypes.CreditNote, SearchParam_SortByTypes.Parm_ID))
+                _lCreditNoteTypeID = Val(_typConnection.prmParameters.GetParamID("INVOICE_RECORD_TYPE", SearchParam_Types.NumField1, eInvoiceRecordType.CreditNote, SearchParam_SortByTypes.Parm_ID))
             End If
 
             Dim lRoundingAcc As Long = Val(_typDefaultValueVar_POS.GetValue("GLACCOUNT_ROUNDING", EnumReturnValue.Value))
@@ -593,7 +593,7 @@ Public Class clsSalesOrderPrint
             End If
             _sRoundingChargeDesc = _typConnection.prmParameters.GetParamID("SALES_EXTRA_CHARGES", SearchParam_Types.Parm_Code, lRoundingAcc, SearchParam_SortByTypes.Parm_Description)
 
-            _bSO_VehicleOn = (Val(_typDefaultValueVar_SO.GetValue("SO_VEHICLE", EnumReturnValue.Value)) = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.Param_Numfield_1))
+            _bSO_VehicleOn = (Val(_typDefaultValueVar_SO.GetValue("SO_VEHICLE", EnumReturnValue.Value)) = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.NumField1))
             If _typDefaultValueVar_SO.GetValue_DefaultValue("PRINT_AGING_ON_INVOICE") = clsYesNoVar.Yes(typConnection) Then
                 ' Ageings are read for the current period, given as year and month in six digits.
                 _dtsAgeings = clsDebtorTransaction.GetAgeings(typInvoice.CustID, Now().ToString("yyyyMM"), False, _typConnection)
@@ -615,7 +615,7 @@ Public Class clsSalesOrderPrint
             If _typInvoice.InvoiceUpdated = YesNoType.No Then
                 ssql = "SELECT SUM(TotalAmount) AS TotalReceived FROM FMS_CashReceiptsHeader "
                 ssql = ssql & "WHERE ProFormaInvoiceID = " & _typInvoice.ID
-                ssql &= " AND StatusID = " & clsParamVar.GetID(_typConnection, "CASH_RECEIPT_STATUS", 0, ReturnTypes.Param_value, False)
+                ssql &= " AND StatusID = " & clsParamVar.GetID(_typConnection, "CASH_RECEIPT_STATUS", 0, ReturnTypes.NumField1, False)
 
                 Dim dtsCurrentBalance As DataSet = _typConnection.dbcConnector.GetDataSet(ssql)
                 Select Case _typConnection.dbcConnector.DatasetIsEmpty(dtsCurrentBalance)
@@ -637,11 +637,11 @@ Public Class clsSalesOrderPrint
                 Else
                     Dim lDocType As Integer
                     ssql = "SELECT TOP 1 ClosingBalanceAmount FROM FMS_DebtorTransaction WHERE DocumentTypeID = "
-                    lDocType = clsParamVar.GetEnum(_typConnection, "INVOICE_RECORD_TYPE", _typInvoice.Type_InvCred, ReturnTypes.Param_value, False)
-                    If lDocType = InvoiceRecordTypes.CreditNote Then
-                        ssql &= clsParamVar.GetID(_typConnection, "DOCUMENT_REF_TYPE", BetterPrintingConstants.eDocumentRefType.SalesCreditNoteInvRef, ReturnTypes.Param_value, False)
+                    lDocType = clsParamVar.GetEnum(_typConnection, "INVOICE_RECORD_TYPE", _typInvoice.Type_InvCred, ReturnTypes.NumField1, False)
+                    If lDocType = eInvoiceRecordType.CreditNote Then
+                        ssql &= clsParamVar.GetID(_typConnection, "DOCUMENT_REF_TYPE", BetterPrintingConstants.eDocumentRefType.SalesCreditNoteInvRef, ReturnTypes.NumField1, False)
                     Else
-                        ssql &= clsParamVar.GetID(_typConnection, "DOCUMENT_REF_TYPE", BetterPrintingConstants.eDocumentRefType.InvoiceHeader, ReturnTypes.Param_value, False)
+                        ssql &= clsParamVar.GetID(_typConnection, "DOCUMENT_REF_TYPE", BetterPrintingConstants.eDocumentRefType.InvoiceHeader, ReturnTypes.NumField1, False)
                     End If
                     ssql &= " AND DocumentReferenceID = " & _typInvoice.ID
                     ' The newest transaction's closing balance is used, with ties on RecordDate
@@ -671,7 +671,7 @@ Public Class clsSalesOrderPrint
             Dim PrintPreview As New Print_Preview.PrintPreview(False)
             ' if instructed to always print then check if there is a default printer
             ' if valid then print to that printer without displaying dialogs to user
-            If _typDefaultValueVar_INV.GetValue_DefaultValue("INVOICE_FORCE_PRINT") = clsYesNoVar.GetValue(_typConnection, YesNoType.Yes, ReturnTypes.Param_Numfield_1) Then
+            If _typDefaultValueVar_INV.GetValue_DefaultValue("INVOICE_FORCE_PRINT") = clsYesNoVar.GetValue(_typConnection, YesNoType.Yes, ReturnTypes.NumField1) Then
                 ' Cancelling this dialog leaves the function with its default return value,
                 ' Nothing, not an empty array.
                 If PrintPreview.ShowPrintDialog(pstPrinterSettings) <> System.Windows.Forms.DialogResult.OK Then
@@ -776,7 +776,7 @@ Public Class clsSalesOrderPrint
                 End If
 
                 'Bool for whether or not to force print preview.  IF this value is set to no and you call printpreview you get a print dialog!
-                Dim bForcePrintPreview As Boolean = _typDefaultValueVar_POS.GetValue_DefaultValue("USE_PRINT_PREVIEW") = clsYesNoVar.GetValue(_typConnection, YesNoType.Yes, ReturnTypes.Param_Numfield_1)
+                Dim bForcePrintPreview As Boolean = _typDefaultValueVar_POS.GetValue_DefaultValue("USE_PRINT_PREVIEW") = clsYesNoVar.GetValue(_typConnection, YesNoType.Yes, ReturnTypes.NumField1)
 
                 ' And binds tighter than Or, so this reads (bPreview And no printer settings) Or
                 ' forced preview. When printer settings are given and preview is not forced, this
@@ -834,7 +834,7 @@ Public Class clsSalesOrderPrint
             Dim sourceArray()() As String
             ReDim sourceArray(-1)
 
-            If _typDefaultValueVar_SO.GetValue_DefaultValue("MULTIPLE_SO_INVOICE") = clsYesNoVar.GetValue(_typConnection, YesNoType.Yes, ReturnTypes.Param_Numfield_1) Then
+            If _typDefaultValueVar_SO.GetValue_DefaultValue("MULTIPLE_SO_INVOICE") = clsYesNoVar.GetValue(_typConnection, YesNoType.Yes, ReturnTypes.NumField1) Then
                 'Get the Copies to be printed for each invoice
                 Dim dtsInvCopies As DataSet = _typConnection.prmParameters.GetParamDataset("SO_INVOICE_COPIES", True, True)
                 If _typConnection.dbcConnector.DatasetIsEmpty(dtsInvCopies) = -1 Then
@@ -1320,7 +1320,7 @@ Public Class clsSalesOrderPrint
             ' same lines. This runs again on every page, but filtering an already filtered array
             ' changes nothing. Line numbers then come from the running count instead of
             ' TextField4.
-            If CLng(Val(_typDefaultValueVar_SO.GetValue("PRINT_ZERO_QTY_LINES", EnumReturnValue.Value))) = clsYesNoVar.GetValue(_typConnection, YesNoType.No, ReturnTypes.Param_Numfield_1) Then
+            If CLng(Val(_typDefaultValueVar_SO.GetValue("PRINT_ZERO_QTY_LINES", EnumReturnValue.Value))) = clsYesNoVar.GetValue(_typConnection, YesNoType.No, ReturnTypes.NumField1) Then
                 bNoZeroLines = False
                 _typInvoice.InvoiceLines = (From value As cls_FMS_InvoiceLines In _typInvoice.InvoiceLines Where value.NumField4 <> 0).ToArray
                 _typSalesOrder.SalesOrderLines = (From value As cls_SalesOrderLine In _typSalesOrder.SalesOrderLines Where value.QtyShipped <> 0).ToArray
@@ -1416,7 +1416,7 @@ Public Class clsSalesOrderPrint
                                     End If
 
                                     lTaxID = .NumField8
-                                    decTaxPercetage = _typConnection.prmParameters.GetParamID("TAX", SearchParam_Types.Parm_Code, lTaxID, SearchParam_SortByTypes.Parm_Numfield_1)
+                                    decTaxPercetage = _typConnection.prmParameters.GetParamID("TAX", SearchParam_Types.Parm_Code, lTaxID, SearchParam_SortByTypes.NumField1)
 
                                     lProductID = CType(_typInvoice.InvoiceLines(_iLineCounter).NumField9, Int64)
                                     typProduct = clsProduct.GetProduct(_typConnection, lProductID, False, True)

@@ -251,7 +251,7 @@ Public Class clsSalesOrderProFormaInvoice
                             sSQL &= "WHERE ProFormaInvoiceID = " & typSalesOrder.ProFormaInvoiceID
                         End If
 
-                        sSQL &= " AND StatusID = " & clsParamVar.GetID(typConnection, "CASH_RECEIPT_STATUS", 0, LANTAVIA.Enums.ReturnTypes.Active, False)
+                        sSQL &= " AND StatusID = " & clsParamVar.GetID(typConnection, "CASH_RECEIPT_STATUS", 0, LANTAVIA.Enums.ReturnTypes.NumField1, False)
 
                         Dim dtsTotalReceived As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
                         Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsTotalReceived)

@@ -479,7 +479,7 @@ Public Class clsSalesOrder_Quote
 
       ' The fleet is loaded only when the SALES_ORDER default SO_VEHICLE holds the record ID of
       ' Yes. Otherwise Fleet is left as it was. Val gives 0 for a non-numeric value.
-      If Val(_typDefault.GetValue("SO_VEHICLE", EnumReturnValue.ID)) <> clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.RecordID) Then
+      If Val(_typDefault.GetValue("SO_VEHICLE", EnumReturnValue.ID)) <> clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.ID) Then
         Exit Sub
       End If
 
@@ -1152,11 +1152,11 @@ Public Class clsSalesOrder_Quote
       ' later call. A cancelled operational ID of 0 causes the lookup to repeat on the next
       ' call.
       If _lCancelledOpStatusID = 0 Then
-        _lCancelledOpStatusID = typConnection.prmParameters.GetParamID("SALES_ORDER_PHYSICAL_STATUS", SearchParam_Types.Value, SalesOrderPhysicalStatusType.Cancelled,
+        _lCancelledOpStatusID = typConnection.prmParameters.GetParamID("SALES_ORDER_PHYSICAL_STATUS", SearchParam_Types.Value, eSalesOrdPhysicalStatus.Cancelled,
                                                                        SearchParam_SortByTypes.SortBy_Value)
-        _lCancelledFinStatusID = typConnection.prmParameters.GetParamID("SALES_ORDER_FINANCIAL_STATUS", SearchParam_Types.Value, SalesOrderFinancialStatusType.Cancelled,
+        _lCancelledFinStatusID = typConnection.prmParameters.GetParamID("SALES_ORDER_FINANCIAL_STATUS", SearchParam_Types.Value, eSalesOrdFinancialStatus.Cancelled,
                                                                         SearchParam_SortByTypes.SortBy_Value)
-        _lPricedFinStatusID = typConnection.prmParameters.GetParamID("SALES_ORDER_FINANCIAL_STATUS", SearchParam_Types.Value, SalesOrderFinancialStatusType.Priced,
+        _lPricedFinStatusID = typConnection.prmParameters.GetParamID("SALES_ORDER_FINANCIAL_STATUS", SearchParam_Types.Value, eSalesOrdFinancialStatus.Priced,
                                                                      SearchParam_SortByTypes.SortBy_Value)
       End If
 

@@ -274,33 +274,33 @@ Partial Public Class clsServerQueue
 
 										typPlanning.LocationReferenceTypeID = clsParamVar.GetID(typConnection, _
 																							"TRACKING_LOCATION", 7, _
-																							ReturnTypes.Value, _
+																							ReturnTypes.NumField1, _
 																							False)
 										typPlanning.StatusID = clsParamVar.GetID(typConnection, _
 																				"TRACKING_STATUS", 19, _
-																				ReturnTypes.Value, _
+																				ReturnTypes.NumField1, _
 																				False)
 
 									ElseIf typConsignment.AutoPickup = 1 Then
 
 										typPlanning.LocationReferenceTypeID = clsParamVar.GetID(typConnection, _
 																								"TRACKING_LOCATION", 3, _
-																								ReturnTypes.Value, _
+																								ReturnTypes.NumField1, _
 																								False)
 										typPlanning.StatusID = clsParamVar.GetID(typConnection, _
 																				"TRACKING_STATUS", 3, _
-																				ReturnTypes.Value, _
+																				ReturnTypes.NumField1, _
 																				False)
 
 									Else
 
 										typPlanning.LocationReferenceTypeID = clsParamVar.GetID(typConnection, _
 																				"TRACKING_LOCATION", 1, _
-																				ReturnTypes.Value, _
+																				ReturnTypes.NumField1, _
 																				False)
 										typPlanning.StatusID = clsParamVar.GetID(typConnection, _
 																				"TRACKING_STATUS", 1, _
-																				ReturnTypes.Value, _
+																				ReturnTypes.NumField1, _
 																				False)
 
 									End If

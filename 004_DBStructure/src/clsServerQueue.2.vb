@@ -52,14 +52,14 @@ Partial Public Class clsServerQueue
             If typServerQueue.ActionEnum = enumAction.PickDespatch Then
                 ' Only PickDespatch checks the current status. The listed statuses stop the pick,
                 ' and any other status carries on.
-                Select Case clsParamVar.GetEnum(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", CLng(drwPick("OperationalStatusID")), ReturnTypes.Both)
-                    Case enumCustomerOrderPhysicalStatus.FullyPresent _
-                        , enumCustomerOrderPhysicalStatus.PickedAutoComplete _
-                        , enumCustomerOrderPhysicalStatus.DespatchSingle _
-                        , enumCustomerOrderPhysicalStatus.WithDD
+                Select Case clsParamVar.GetEnum(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", CLng(drwPick("OperationalStatusID")), ReturnTypes.NumField1)
+                    Case eCustOrdPhysicalStatus.FullyPresent _
+                        , eCustOrdPhysicalStatus.PickedAutoComplete _
+                        , eCustOrdPhysicalStatus.DespatchSingle _
+                        , eCustOrdPhysicalStatus.WithDD
                         typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, New Exception("Unable pick Customer Order ID " & lngOrderID & " as it has already been picked"), MsgBoxStyle.Critical)
                         Return False 'Unable to process
-                    Case enumCustomerOrderPhysicalStatus.Cancelled
+                    Case eCustOrdPhysicalStatus.Cancelled
                         typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, New Exception("Unable pick Customer Order ID " & lngOrderID & " as it has been cancelled"), MsgBoxStyle.Critical)
                         Return False 'Unable to process
                 End Select
@@ -280,7 +280,7 @@ Partial Public Class clsServerQueue
             ' Terminate leaves the order PartPicked and puts the shipped stock-on-hand quantities
             ' back into reserved stock.
             If typServerQueue.ActionEnum = enumAction.PickDespatchTerminate Then
-                strSQL.AppendLine(" UPDATE CustomerOrder SET OperationalStatusID = " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", enumCustomerOrderPhysicalStatus.PartPicked, ReturnTypes.Both))
+                strSQL.AppendLine(" UPDATE CustomerOrder SET OperationalStatusID = " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.PartPicked, ReturnTypes.NumField1))
                 strSQL.AppendLine(", AssignedToID = 0 ")
                 strSQL.AppendLine(", LastUpdated = getdate() ")
                 strSQL.AppendLine(" WHERE ID = " & lngOrderID)
@@ -335,7 +335,7 @@ Partial Public Class clsServerQueue
                 If typServerQueue.ActionEnum = enumAction.PickDespatch Then
                     ' The picked status is set only for PickDespatch, after the commitments are
                     ' recalculated.
-                    strSQL.AppendLine(" UPDATE CustomerOrder SET OperationalStatusID = " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", enumCustomerOrderPhysicalStatus.PickedAutoComplete, ReturnTypes.Both))
+                    strSQL.AppendLine(" UPDATE CustomerOrder SET OperationalStatusID = " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.PickedAutoComplete, ReturnTypes.NumField1))
                     strSQL.AppendLine(", AssignedToID = 0 ")
                     strSQL.AppendLine(", LastUpdated = GETDATE() ")
                     strSQL.AppendLine(" WHERE ID = " & lngOrderID)

@@ -345,8 +345,8 @@ Partial Public Class clsServerQueue
         Dim sbSQL As New StringBuilder
         Try
 
-            Dim lPhysicalStatusStarted As Long = clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", CustomerOrderPhysicalStatus.Started, ReturnTypes.ID, False)
-            Dim lPhysicalStatusCompleted As Long = clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", CustomerOrderPhysicalStatus.Completed, ReturnTypes.ID, False)
+            Dim lPhysicalStatusStarted As Long = clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.Started, ReturnTypes.ID, False)
+            Dim lPhysicalStatusCompleted As Long = clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.Completed, ReturnTypes.ID, False)
             Dim lPickBinTypeID As Long = clsParamVar.GetID(typConnection, "WMS_BIN_LOCATION_TYPE", WMS_BinLocationTypes.PickingArea, ReturnTypes.ID, False)
             Dim lPutAwayBinTypeID As Long = clsParamVar.GetID(typConnection, "WMS_BIN_LOCATION_TYPE", WMS_BinLocationTypes.PutawayArea, ReturnTypes.ID, False)
 

@@ -443,7 +443,7 @@ Partial Public Class clsServerQueue
 
                 If bResult Then
                     ' send order email if required
-                    Dim bSendEmail As Boolean = _typStockOrderDefaults.GetValue_DefaultValue("STOCKORD_SEND_EMAIL") = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.ValueType)
+                    Dim bSendEmail As Boolean = _typStockOrderDefaults.GetValue_DefaultValue("STOCKORD_SEND_EMAIL") = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.ID)
                     Dim bHideEmail As Boolean = _typStockOrderDefaults.GetValue_HideValue("STOCKORD_SEND_EMAIL")
                     If bIsConsignment And Not bHideEmail = True Then
                         bSendEmail = False

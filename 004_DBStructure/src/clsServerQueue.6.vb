@@ -55,7 +55,7 @@ Partial Public Class clsServerQueue
 
             With typPutaway
                 .PutAwayDate = Today()
-                .StatusID = clsParamVar.GetID(typConnection, "PUT_AWAY_STATUS", 1, LANTAVIA.Enums.ReturnTypes.ParamDisplayOnly, False)
+                .StatusID = clsParamVar.GetID(typConnection, "PUT_AWAY_STATUS", 1, LANTAVIA.Enums.ReturnTypes.NumField1, False)
                 .WarehouseID = rowStockOrder.Item("WarehouseID")
                 .BinLocationID = lBinLocationID
                 .PrincipalID = rowStockOrder.Item("PrincipalID")

@@ -36,8 +36,8 @@ Partial Class clsServerQueue
 
                 ' Only slips in Picking or AwaitingPicking may be processed; any other status is
                 ' reported and nothing is written.
-                Select Case clsParamVar.GetEnum(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", drBulkSlip("StatusID"), ReturnTypes.Value, False)
-                    Case CUSTOMER_ORDER_PHYSICAL_STATUS.Picking, CUSTOMER_ORDER_PHYSICAL_STATUS.AwaitingPicking
+                Select Case clsParamVar.GetEnum(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", drBulkSlip("StatusID"), ReturnTypes.NumField1, False)
+                    Case eCustOrdPhysicalStatus.Picking, eCustOrdPhysicalStatus.AwaitingPicking
                         ' The slip must still be assigned to the user who queued the pick.
                         If drBulkSlip("AssignedToID") <> typServerQueue.UserID Then
                             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, New Exception("Unable to pick order no " & drBulkSlip("SlipNumber") & " as it has been assigned to another user."), vbCritical)
@@ -66,7 +66,7 @@ Partial Class clsServerQueue
             [strSQL].AppendLine(" DELETE CustomerOrderBatchDetail FROM CustomerOrderBatchDetail ")
             [strSQL].AppendLine(" INNER JOIN CustomerOrder ON CustomerOrder.ID = CustomerOrderBatchDetail.CustomerOrderID ")
             [strSQL].AppendLine(" WHERE CustomerOrder.BulkPickSlipID = " + lngBulkPickID.ToString + " And QtyShipped <> 0 ")
-            strSQL.AppendLine(" And CustomerOrder.OperationalStatusID <> " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", CUSTOMER_ORDER_PHYSICAL_STATUS.Cancelled, ReturnTypes.Value, False))
+            strSQL.AppendLine(" And CustomerOrder.OperationalStatusID <> " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.Cancelled, ReturnTypes.NumField1, False))
             [strSQL].AppendLine(" And CustomerOrderBatchDetail.QtyOrdered = 0 ")
 
             strSQL.AppendLine("UPDATE CustomerOrderBatchDetail SET QtyShipped = 0, SOHQtyShipped = 0, ProdWHBatchBinID = 0")
@@ -74,13 +74,13 @@ Partial Class clsServerQueue
             strSQL.AppendLine(" FROM CustomerOrderBatchDetail ")
             strSQL.AppendLine(" INNER JOIN CustomerOrder On CustomerOrder.ID = CustomerOrderBatchDetail.CustomerOrderID ")
             strSQL.AppendLine(" WHERE CustomerOrder.BulkPickSlipID = " + lngBulkPickID.ToString + " And (QtyShipped <> 0 Or QtyPicked <> 0) ")
-            strSQL.AppendLine(" And CustomerOrder.OperationalStatusID <> " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", CUSTOMER_ORDER_PHYSICAL_STATUS.Cancelled, ReturnTypes.Value, False))
+            strSQL.AppendLine(" And CustomerOrder.OperationalStatusID <> " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.Cancelled, ReturnTypes.NumField1, False))
 
 
             [strSQL].AppendLine(" DELETE CustomerOrderPackage FROM CustomerOrderPackage ")
             [strSQL].AppendLine(" INNER JOIN CustomerOrder On CustomerOrder.ID = CustomerOrderPackage.CustomerOrderID ")
             [strSQL].AppendLine(" WHERE CustomerOrder.BulkPickSlipID = " + lngBulkPickID.ToString)
-            strSQL.AppendLine(" And CustomerOrder.OperationalStatusID <> " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", CUSTOMER_ORDER_PHYSICAL_STATUS.Cancelled, ReturnTypes.Value, False))
+            strSQL.AppendLine(" And CustomerOrder.OperationalStatusID <> " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.Cancelled, ReturnTypes.NumField1, False))
 
 
             ' Back-order quantity goes back to 0 when the order does not allow partial back
@@ -93,7 +93,7 @@ Partial Class clsServerQueue
             [strSQL].AppendLine(" FROM CustomerOrderLine ")
             [strSQL].AppendLine(" INNER JOIN CustomerOrder ON CustomerOrder.ID = CustomerOrderLine.CustomerOrderID ")
             [strSQL].AppendLine(" WHERE CustomerOrder.BulkPickSlipID = " + lngBulkPickID.ToString)
-            strSQL.AppendLine(" And CustomerOrder.OperationalStatusID <> " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", CUSTOMER_ORDER_PHYSICAL_STATUS.Cancelled, ReturnTypes.Value, False))
+            strSQL.AppendLine(" And CustomerOrder.OperationalStatusID <> " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.Cancelled, ReturnTypes.NumField1, False))
 
             ' ShortPickFlag is written back from the slip row loaded above, not from the lines.
             strSQL.AppendLine(" UPDATE CustomerOrderBulkSlip SET ShortPickFlag = " & dsCustomerOrderBulkSlip.Tables(0).Rows(0).Item("ShortPickFlag"))
@@ -176,16 +176,16 @@ Partial Class clsServerQueue
             ' Consolidated picks move every non-cancelled order and the slip to AwaitingTransfer
             ' and clear their assignment. They do not run PickBulkCustOrder.
             If blnOK And typServerQueue.ActionEnum = eServerQueueAction.CustomerOrderBulkPick_Consolidated Then
-                strSQL.Append(" UPDATE CustomerOrder SET OperationalStatusID = " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", CUSTOMER_ORDER_PHYSICAL_STATUS.AwaitingTransfer, ReturnTypes.Value, False))
+                strSQL.Append(" UPDATE CustomerOrder SET OperationalStatusID = " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.AwaitingTransfer, ReturnTypes.NumField1, False))
                 strSQL.Append(", AssignedToID = 0 ")
                 strSQL.Append(", LastUpdated = getdate() ")
                 strSQL.Append(" WHERE BulkPickSlipID = " + lngBulkPickID.ToString)
-                strSQL.AppendLine(" And CustomerOrder.OperationalStatusID <> " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", CUSTOMER_ORDER_PHYSICAL_STATUS.Cancelled, ReturnTypes.Value, False))
+                strSQL.AppendLine(" And CustomerOrder.OperationalStatusID <> " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.Cancelled, ReturnTypes.NumField1, False))
 
                 blnOK = typConnection.dbcConnector.ExecTransaction(strSQL.ToString)
                 strSQL.Clear()
 
-                strSQL.Append(" UPDATE CustomerOrderBulkSlip SET StatusID = " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", CUSTOMER_ORDER_PHYSICAL_STATUS.AwaitingTransfer, ReturnTypes.Value, False))
+                strSQL.Append(" UPDATE CustomerOrderBulkSlip SET StatusID = " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.AwaitingTransfer, ReturnTypes.NumField1, False))
                 strSQL.Append(", AssignedToID = 0 ")
                 strSQL.Append(", LastUpdated = GetDate() ")
                 strSQL.AppendLine(" WHERE ID = " + lngBulkPickID.ToString)
@@ -233,7 +233,7 @@ Partial Class clsServerQueue
                 strSQL.AppendLine("  FROM CustomerOrder")
                 strSQL.AppendLine(" WHERE CustomerOrder.BulkPickSlipID = " & lngBulkPickID & ") AS Lines ON Lines.CustomerOrderID = CustomerOrder.ID")
                 strSQL.AppendLine(" WHERE CustomerOrder.BulkPickSlipID = " + lngBulkPickID.ToString)
-                strSQL.AppendLine(" AND CustomerOrder.OperationalStatusID <> " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", CUSTOMER_ORDER_PHYSICAL_STATUS.Cancelled, ReturnTypes.Value, False))
+                strSQL.AppendLine(" AND CustomerOrder.OperationalStatusID <> " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.Cancelled, ReturnTypes.NumField1, False))
                 If blnOK Then blnOK = typConnection.dbcConnector.ExecTransaction(strSQL.ToString)
                 strSQL.Clear()
 
@@ -264,9 +264,9 @@ Partial Class clsServerQueue
             If blnOK And typServerQueue.ActionEnum = eServerQueueAction.CustomerOrderBulkPick Then
 
 
-                strSQL.AppendLine(" UPDATE CustomerOrder SET OperationalStatusID = " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", CUSTOMER_ORDER_PHYSICAL_STATUS.Picked, ReturnTypes.Value, False))
+                strSQL.AppendLine(" UPDATE CustomerOrder SET OperationalStatusID = " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.Picked, ReturnTypes.NumField1, False))
                 strSQL.AppendLine(" WHERE BulkPickSlipID = " & lngBulkPickID)
-                strSQL.AppendLine(" AND CustomerOrder.OperationalStatusID <> " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", CUSTOMER_ORDER_PHYSICAL_STATUS.Cancelled, ReturnTypes.Value, False))
+                strSQL.AppendLine(" AND CustomerOrder.OperationalStatusID <> " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.Cancelled, ReturnTypes.NumField1, False))
 
                 blnOK = typConnection.dbcConnector.ExecTransaction(strSQL.ToString)
                 strSQL.Clear()
@@ -390,7 +390,7 @@ Partial Class clsServerQueue
             strSQL &= " FROM CustomerOrder "
             strSQL &= " LEFT JOIN TMS_Consignment ON TMS_Consignment.ID = CustomerOrder.ConsignmentID "
             strSQL &= " WHERE CustomerOrder.BulkPickSlipID = " & lBulkPickingSlipID
-            strSQL &= " AND CustomerOrder.OperationalStatusID <> " & clsParamVar.GetID(typconnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", CUSTOMER_ORDER_PHYSICAL_STATUS.Cancelled, ReturnTypes.Value, False)
+            strSQL &= " AND CustomerOrder.OperationalStatusID <> " & clsParamVar.GetID(typconnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.Cancelled, ReturnTypes.NumField1, False)
             strSQL &= " ) AS Lines where ConsignmentID <> 0 "
             strSQL &= " Order By OrderPosition "
 

@@ -426,7 +426,7 @@ Public Class clsStandingJNLDetail
             Dim lCurrencyID As Long = clsCompanyInfo.GetCompanyInfo(typConnection).OperCurrencyID
             ' The fallback currency code is read once here and used for every row without a
             ' matching Param entry.
-            Dim sCurrencyType As String = clsParamVar.GetValue(typConnection, "CURRENCY_TYPE", ReturnTypes.InkCode, lCurrencyID, ReturnTypes.Code, False, False)
+            Dim sCurrencyType As String = clsParamVar.GetValue(typConnection, "CURRENCY_TYPE", ReturnTypes.ID, lCurrencyID, ReturnTypes.Code, False, False)
 
             sSQL = " SELECT " & vbNewLine
             sSQL &= " JD.* " & vbNewLine

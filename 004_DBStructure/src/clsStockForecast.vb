@@ -1050,7 +1050,7 @@ LineNext:
             sSQL &= " FROM PurchaseOrder "
             sSQL &= " INNER JOIN PurchaseOrderLine ON PurchaseOrderLine.PurchaseOrderID = PurchaseOrder.ID "
 
-            sSQL &= " WHERE PurchaseOrder.StatusID = " & clsParamVar.GetID(typConnection, "PURCHASE_ORDER_STATUS", LANTAVIA.Enums.PurchaseOrderOperationalStatusTypes.Forecast, LANTAVIA.Enums.ReturnTypes.NumField1, False)
+            sSQL &= " WHERE PurchaseOrder.StatusID = " & clsParamVar.GetID(typConnection, "PURCHASE_ORDER_STATUS", ePurchaseOrderStatus.Forecast, LANTAVIA.Enums.ReturnTypes.NumField1, False)
             sSQL &= " AND PurchaseOrderLine.ProductID IN("
             Dim rowProduct As DataRow
             lProductID = CLng(dtsProducts.Tables(0).Rows(0).Item("ProductID"))

@@ -262,7 +262,7 @@ Public Class clsStockMovementPrint : Implements IDisposable
             ' Product-line mode is switched on when the STOCK_MOVEMENT default
             ' SM_PRINT_PRODUCTBATCHLINE equals the YN1 database value. It is only switched off in
             ' GetLines, when there are no bin detail rows.
-            If _typMovementDefaults.GetValue_DefaultValue("SM_PRINT_PRODUCTBATCHLINE") = Val(clsYesNoVar.GetValue(typConnection, YesNoType.YN1, ReturnTypes.DBValue)) Then
+            If _typMovementDefaults.GetValue_DefaultValue("SM_PRINT_PRODUCTBATCHLINE") = Val(clsYesNoVar.GetValue(typConnection, YesNoType.YN1, ReturnTypes.ID)) Then
                 _bBatchBinOnProductLine = True
             End If
 

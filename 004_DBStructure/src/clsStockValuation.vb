@@ -216,7 +216,7 @@ Partial Public Class clsStockValuation
 				' stocktake, by ID rather than by date. Movements with a higher ID are rolled
 				' back, and the valuation date is not used here.
 				If .StocktakeID > 0 Then
-					sSQL &= " WMS_StockTransaction.ID > (SELECT TOP 1 ID FROM WMS_StockTransaction WHERE TransactionType = " & CInt(eStockTransactionType.Stocktake)
+					sSQL &= " WMS_StockTransaction.ID > (SELECT TOP 1 ID FROM WMS_StockTransaction WHERE TransactionType = " & CInt(StockTransType.STOCKTAKE)
 					sSQL &= " AND ReferenceID = " & .StocktakeID & "ORDER BY ID DESC) "
 				Else
 					sSQL &= " DocumentDate > " & typConnection.dbcConnector.Date2SQL(dteDate)

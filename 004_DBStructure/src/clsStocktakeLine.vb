@@ -346,7 +346,7 @@ Public Class clsStocktakeLine
             sSQL = sSQL.Replace("%ShowPreCount%", 0)
             ' The status ID is looked up through the STOCKTAKE_STATUS parameter, using 3 as the
             ' key.
-            sSQL = sSQL.Replace("%EntryCompletedStatusID%", clsParamVar.GetID(typConnection, "STOCKTAKE_STATUS", 3, ReturnTypes.Key, False))
+            sSQL = sSQL.Replace("%EntryCompletedStatusID%", clsParamVar.GetID(typConnection, "STOCKTAKE_STATUS", 3, ReturnTypes.NumField1, False))
             sSQL = sSQL.Replace("%LangID%", typConnection.chlHandler.Language.CurrentLanguageID)
 
             'Problem with display if an issue occur: Might mean French is incorrectly set and display languageid instead text

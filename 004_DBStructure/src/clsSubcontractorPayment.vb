@@ -204,7 +204,7 @@ Public Class clsSubcontractorPayment
 		Try
 			' The status ID is looked up on every call. Val turns non-numeric text into 0, so an
 			' unresolved status would write StatusID 0.
-			Dim lLANTAVIAStatusCancelledID As Long = CLng(Val(clsSubcontractorPaymentStatusVar.GetValue(eSubcontractorPaymentStatus.Cancelled, LANTAVIA.Enums.ReturnTypes.ReturnID, typConnection)))
+			Dim lLANTAVIAStatusCancelledID As Long = CLng(Val(clsSubcontractorPaymentStatusVar.GetValue(eSubcontractorPaymentStatus.Cancelled, LANTAVIA.Enums.ReturnTypes.ID, typConnection)))
 			
 			sSQL += " UPDATE [SubcontractorPaymentHeader] "
 			sSQL += " SET [StatusID] = " & lLANTAVIAStatusCancelledID

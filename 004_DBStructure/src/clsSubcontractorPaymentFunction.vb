@@ -9,7 +9,7 @@ Public Class clsSubcontractorPaymentFunction
 
 		Try
 			' Val gives 0 for a non-numeric lookup result, so StatusID would then be set to 0.
-			Dim lStatusID As Long = Val(clsSubcontractorPaymentStatusVar.GetValue(eSubcontractorPaymentStatus.CANCELLED, LANTAVIA.Enums.ReturnTypes.ID_Value, typConnection))
+			Dim lStatusID As Long = Val(clsSubcontractorPaymentStatusVar.GetValue(eSubcontractorPaymentStatus.CANCELLED, LANTAVIA.Enums.ReturnTypes.ID, typConnection))
 			sSQL = " UPDATE [SubcontractorPaymentHeader] "
 			sSQL &= " SET [StatusID] = " & CStr(lStatusID)
 			sSQL &= " WHERE [InvoiceID] = " & CStr(lInvoiceID)

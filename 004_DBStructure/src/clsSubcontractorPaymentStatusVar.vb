@@ -42,39 +42,39 @@ Public Class clsSubcontractorPaymentStatusVar
                 .RowFilter = " [Numfield1] = " & Val(eStatus)
                 If .Count = 1 Then
                     Select Case eReturnField
-                        Case ReturnTypes.ReturnDescription
+                        Case ReturnTypes.Description
                             sValue = .Item(0).Item("Description").ToString
-                        Case ReturnTypes.ReturnID
+                        Case ReturnTypes.ID
                             sValue = .Item(0).Item("ID").ToString
-                        Case ReturnTypes.ReturnNumField1
+                        Case ReturnTypes.NumField1
                             sValue = .Item(0).Item("NumField1").ToString
-                        Case ReturnTypes.ReturnNumField2
+                        Case ReturnTypes.NumField2
                             sValue = .Item(0).Item("NumField2").ToString
-                        Case ReturnTypes.ReturnNumField3
+                        Case ReturnTypes.NumField3
                             sValue = .Item(0).Item("NumField3").ToString
-                        Case ReturnTypes.ReturnNumField4
+                        Case ReturnTypes.NumField4
                             sValue = .Item(0).Item("NumField4").ToString
-                        Case ReturnTypes.ReturnNumField5
+                        Case ReturnTypes.NumField5
                             sValue = .Item(0).Item("NumField5").ToString
-                        Case ReturnTypes.ReturnFlagField1
+                        Case ReturnTypes.FlagField1
                             sValue = .Item(0).Item("FlagField1").ToString
-                        Case ReturnTypes.ReturnFlagField2
+                        Case ReturnTypes.FlagField2
                             sValue = .Item(0).Item("FlagField2").ToString
-                        Case ReturnTypes.ReturnFlagField3
+                        Case ReturnTypes.FlagField3
                             sValue = .Item(0).Item("FlagField3").ToString
-                        Case ReturnTypes.ReturnFlagField4
+                        Case ReturnTypes.FlagField4
                             sValue = .Item(0).Item("FlagField4").ToString
-                        Case ReturnTypes.ReturnFlagField5
+                        Case ReturnTypes.FlagField5
                             sValue = .Item(0).Item("FlagField5").ToString
-                        Case ReturnTypes.ReturnTextField1
+                        Case ReturnTypes.TextField1
                             sValue = .Item(0).Item("TextField1").ToString
-                        Case ReturnTypes.ReturnTextField2
+                        Case ReturnTypes.TextField2
                             sValue = .Item(0).Item("TextField2").ToString
-                        Case ReturnTypes.ReturnTextField3
+                        Case ReturnTypes.TextField3
                             sValue = .Item(0).Item("TextField3").ToString
-                        Case ReturnTypes.ReturnTextField4
+                        Case ReturnTypes.TextField4
                             sValue = .Item(0).Item("TextField4").ToString
-                        Case ReturnTypes.ReturnTextField5
+                        Case ReturnTypes.TextField5
                             sValue = .Item(0).Item("TextField5").ToString
                     End Select
                 End If

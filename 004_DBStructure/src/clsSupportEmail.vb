@@ -240,7 +240,7 @@ Public Class clsSupportEmail
             Dim blnAllEmailsSuccess As Boolean = True
             Dim sMailServer As String = "", sEmailSender As String = "", sEmailReceiver As String = ""
 
-            Dim lEmailType As Long = clsParamVar.GetID(typConnection, "EMAILING_TYPE", 2, ReturnTypes.Insert_If_Missing, False)
+            Dim lEmailType As Long = clsParamVar.GetID(typConnection, "EMAILING_TYPE", 2, ReturnTypes.NumField1, False)
             ' In the EMAIL_SETUP row chosen by EMAILING_TYPE, Description holds the default
             ' sender, TextField1 the mail server and TextField2 the default receiver.
             Dim typParam As LANTAVIA.Entities.cls_Param = typConnection.prmParameters.GetParamClass("EMAIL_SETUP", LANTAVIA.Enums.SearchParam_SortByTypes.ID, lEmailType)
@@ -348,7 +348,7 @@ Public Class clsSupportEmail
 
             If lstEmailsToSend.Count > 0 Then
                 Dim typUser As LANTAVIA.Entities.cls_User = clsUser.GetUser(typConnection.chlHandler.UserID, typConnection)
-                Dim lEmailType As Long = clsParamVar.GetID(typConnection, "EMAILING_TYPE", 2, ReturnTypes.Insert_If_Missing, False)
+                Dim lEmailType As Long = clsParamVar.GetID(typConnection, "EMAILING_TYPE", 2, ReturnTypes.NumField1, False)
                 sMailServer = typConnection.prmParameters.GetParamClass("EMAIL_SETUP", LANTAVIA.Enums.SearchParam_SortByTypes.ID, lEmailType).TextField1
 
                 sEmailSender = typUser.Email
@@ -388,7 +388,7 @@ Public Class clsSupportEmail
         ShouldSendToDefaultEmailAddress = ""
         Try
             Dim sEmailReceiver_default As String = ""
-            Dim lEmailType As Long = clsParamVar.GetID(typConnection, "EMAILING_TYPE", 2, ReturnTypes.Insert_If_Missing, False)
+            Dim lEmailType As Long = clsParamVar.GetID(typConnection, "EMAILING_TYPE", 2, ReturnTypes.NumField1, False)
             sEmailReceiver_default = typConnection.prmParameters.GetParamClass("EMAIL_SETUP", LANTAVIA.Enums.SearchParam_SortByTypes.ID, lEmailType).TextField2
             Dim sEmailReceiver As String = typUser.Email
             If typConnection.chlHandler.MLMsg_Handler(typConnection.chlHandler.GetMLMessage("frmSupport_8", sEmailReceiver_default),
@@ -409,7 +409,7 @@ Public Class clsSupportEmail
         ShouldSendFromDefaultEmailAddress = ""
         Try
             Dim sEmailSender_default As String = ""
-            Dim lEmailType As Long = clsParamVar.GetID(typConnection, "EMAILING_TYPE", 2, ReturnTypes.Insert_If_Missing, False)
+            Dim lEmailType As Long = clsParamVar.GetID(typConnection, "EMAILING_TYPE", 2, ReturnTypes.NumField1, False)
             sEmailSender_default = typConnection.prmParameters.GetParamClass("EMAIL_SETUP", LANTAVIA.Enums.SearchParam_SortByTypes.ID, lEmailType).Description
 
             Dim sEmailSender As String = typUser.Email

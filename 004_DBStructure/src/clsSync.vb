@@ -56,7 +56,7 @@ Public Class clsSync
                 lastSyncDateTime As DateTimeOffset,
                 dteProcessStartTime As DateTimeOffset,
                 bSyncByID As Boolean
-            ) As cls_Sync.SyncResult
+            ) As cls_Sync.SyncResult Implements ISyncConfigMethod.GetSelectDataset
         Try
             Dim syncResult As New cls_Sync.SyncResult()
             Dim stbGUIDJoins As New System.Text.StringBuilder
@@ -851,5 +851,19 @@ Public Class clsSync
         Catch ex As Exception
             _gchlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
+    End Function
+
+    ''' <summary>
+    ''' GetDataToSync with the process start time before bSyncByID (the order cls_ParamSync uses).
+    ''' </summary>
+    Public Function GetDataToSync(typConnection As LANTAVIA.Interfaces.IConnectionVars, syncConfig As cls_SyncConfig, chunkSize As Integer, lastSyncGUID As Guid, lastSyncID As Long, syncFilters As List(Of cls_Sync.SyncFilter), lastSyncDateTime As DateTimeOffset, dteProcessStartTime As DateTimeOffset, bSyncByID As Boolean) As cls_Sync.SyncResult Implements ISyncConfigMethod.GetDataToSync
+        Return GetDataToSync(typConnection, syncConfig, chunkSize, lastSyncGUID, lastSyncID, syncFilters, lastSyncDateTime, bSyncByID, dteProcessStartTime)
+    End Function
+
+    ''' <summary>
+    ''' The update of one row; the referenced parameters are not needed here.
+    ''' </summary>
+    Public Function GetSQL_Update(typConnection As LANTAVIA.Interfaces.IConnectionVars, params As DataTable, ByVal row As DataRow, syncConfig As cls_SyncConfig, bSyncByID As Boolean) As String Implements ISyncConfigMethod.GetSQL_Update
+        Return GetSQL_Update(typConnection, row, syncConfig, bSyncByID)
     End Function
 End Class

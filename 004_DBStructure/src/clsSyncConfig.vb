@@ -951,7 +951,7 @@ Public Class clsSyncConfig
             Dim stbSQL As New StringBuilder
 
             If lstProcessResults Is Nothing OrElse lstProcessResults.Count = 0 Then Return True
-            Dim lDocTypeID As Long = clsParamVar.GetID(typConnection, "DOCUMENT_REF_TYPE", DocRefTypes.INVOICE)
+            Dim lDocTypeID As Long = clsParamVar.GetID(typConnection, "DOCUMENT_REF_TYPE", eDocumentReferenceType.Debtor_Invoice)
             For Each typProcessResult As cls_Sync.SyncResult In lstProcessResults
                 stbSQL.Clear()
                 'Need to ensure the Postprocessing has been done
@@ -1208,7 +1208,7 @@ Public Class clsSyncConfig
                 stbSQL.AppendLine(" WHERE PurchaseOrder.PostProcessed = 0 ")
                 stbSQL.AppendLine(" AND PurchaseOrder.OrderTypeID = " & clsParamVar.GetID(typConnection, "PURCHASE_ORDER_TYPE", PurchaseOrderType.TransferWHpoLine))
                 stbSQL.AppendLine(" AND PurchaseOrderLine.QtyOrdered <> PurchaseOrderLine.QtyReceived ")
-                stbSQL.AppendLine(" AND PurchaseOrder.StatusID = " & clsParamVar.GetID(typConnection, "PURCHASE_ORDER_STATUS", PurchaseOrderStatus.AllocatedToHeader))
+                stbSQL.AppendLine(" AND PurchaseOrder.StatusID = " & clsParamVar.GetID(typConnection, "PURCHASE_ORDER_STATUS", ePurchaseOrderStatus.AllocatedToHeader))
                 stbSQL.AppendLine(" AND PurchaseOrderLine.GUID = '" & typProcessResult.GUID.ToString & "'")
                 dtsPOHeaders = typConnection.dbcConnector.GetDataSet(stbSQL.ToString)
                 Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsPOHeaders)
@@ -1381,7 +1381,7 @@ Public Class clsSyncConfig
                 stbSQL.Clear()
                 stbSQL.AppendLine("SELECT FMS_CashReceiptsHeader.ID ")
                 stbSQL.AppendLine(", (SELECT TOP 1 DebtorTrans.ID FROM FMS_DebtorTransaction AS DebtorTrans WHERE DebtorID = FMS_CashReceiptsHeader.CustomerID ")
-                stbSQL.AppendLine(" AND DebtorTrans.TransactionTypeID = " & clsParamVar.GetID(typConnection, "DEBTOR_TXN_RECORD_TYPE", DebtorTxnRecordType.ReceiptTransaction))
+                stbSQL.AppendLine(" AND DebtorTrans.TransactionTypeID = " & clsParamVar.GetID(typConnection, "DEBTOR_TXN_RECORD_TYPE", eDebtorTransactionRecordType.Receipt))
                 stbSQL.AppendLine(" AND DebtorTrans.PaymentReferenceID = FMS_CashReceiptsHeader.ID ")
                 stbSQL.AppendLine(") AS FirstTransID ")
                 stbSQL.AppendLine("FROM FMS_CashReceiptsHeader ")
@@ -1452,7 +1452,7 @@ Public Class clsSyncConfig
                     typConnection.dbcConnector.BeginTransaction()
                     stbSQL.Clear()
                     stbSQL.AppendLine("IF NOT EXISTS(SELECT ID FROM FMS_DebtorTransaction WHERE DebtorID = " & typCashReceipt.CustomerID)
-                    stbSQL.AppendLine(" AND TransactionTypeID = " & clsParamVar.GetID(typConnection, "DEBTOR_TXN_RECORD_TYPE", DebtorTxnRecordType.ReceiptTransaction))
+                    stbSQL.AppendLine(" AND TransactionTypeID = " & clsParamVar.GetID(typConnection, "DEBTOR_TXN_RECORD_TYPE", eDebtorTransactionRecordType.Receipt))
                     stbSQL.AppendLine(" AND PaymentReferenceID = " & typCashReceipt.ID & ")")
                     stbSQL.AppendLine("BEGIN")
                     sCashReceiptsHeaderPrefix = clsCashReceipt.GetSQL_UpdateCashReceipt(typCashReceipt, True, typCashReceipt.GLPeriodID, typConnection, True)
@@ -1526,7 +1526,7 @@ Public Class clsSyncConfig
                 stbSQL.Clear()
                 stbSQL.AppendLine("SELECT DISTINCT FMS_CashReceiptsLines.CashReceiptsHeaderID ")
                 stbSQL.AppendLine(", (SELECT TOP 1 DebtorTrans.ID FROM FMS_DebtorTransaction AS DebtorTrans WHERE DebtorID = FMS_CashReceiptsHeader.CustomerID ")
-                stbSQL.AppendLine(" AND DebtorTrans.TransactionTypeID = " & clsParamVar.GetID(typConnection, "DEBTOR_TXN_RECORD_TYPE", DebtorTxnRecordType.ReceiptTransaction))
+                stbSQL.AppendLine(" AND DebtorTrans.TransactionTypeID = " & clsParamVar.GetID(typConnection, "DEBTOR_TXN_RECORD_TYPE", eDebtorTransactionRecordType.Receipt))
                 stbSQL.AppendLine(" AND DebtorTrans.PaymentReferenceID = FMS_CashReceiptsHeader.ID ")
                 stbSQL.AppendLine(") AS FirstTransID ")
                 stbSQL.AppendLine(" FROM FMS_CashReceiptsLines ")
@@ -1615,9 +1615,9 @@ Public Class clsSyncConfig
                 stbSQL.AppendLine("SELECT FMS_DebtorJournal.* ")
                 stbSQL.AppendLine(", (SELECT TOP 1 ID FROM FMS_DebtorTransaction AS DebtorTrans WHERE ")
                 stbSQL.AppendLine("(FMS_DebtorJournal.InvoiceID > 0 AND DebtorTrans.DocumentReferenceID = FMS_DebtorJournal.InvoiceID AND DebtorTrans.PaymentReferenceID = FMS_DebtorJournal.ID")
-                stbSQL.AppendLine(" AND DebtorTrans.DocumentTypeID = " & clsParamVar.GetID(typConnection, "DOCUMENT_REF_TYPE", DocRefTypes.Invoice) & ")")
+                stbSQL.AppendLine(" AND DebtorTrans.DocumentTypeID = " & clsParamVar.GetID(typConnection, "DOCUMENT_REF_TYPE", eDocumentReferenceType.Debtor_Invoice) & ")")
                 stbSQL.AppendLine(" OR (FMS_DebtorJournal.InvoiceID = 0 AND DebtorTrans.DocumentReferenceID = FMS_DebtorJournal.ID ")
-                stbSQL.AppendLine(" AND DebtorTrans.DocumentTypeID = " & clsParamVar.GetID(typConnection, "DOCUMENT_REF_TYPE", DocRefTypes.CashJournal) & ")")
+                stbSQL.AppendLine(" AND DebtorTrans.DocumentTypeID = " & clsParamVar.GetID(typConnection, "DOCUMENT_REF_TYPE", eDocumentReferenceType.CashJournal) & ")")
                 stbSQL.AppendLine(") AS FirstTransID ")
                 stbSQL.AppendLine("FROM FMS_DebtorJournal ")
                 stbSQL.AppendLine(" WHERE FMS_DebtorJournal.JournalUpdated = " & YesNoType.Yes)

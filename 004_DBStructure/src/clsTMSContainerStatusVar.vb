@@ -18,7 +18,7 @@ Public Class clsTMSContainerStatusVar
         End Try
     End Sub
 
-    Public Shared Function GetValue(ByVal eStatus As eTMSContainerStatus, ByVal typConnection As IConnectionVars, Optional ByVal eField As ReturnTypes = ReturnTypes.RET_SHORT_NAME) As String
+    Public Shared Function GetValue(ByVal eStatus As eTMSContainerStatus, ByVal typConnection As IConnectionVars, Optional ByVal eField As ReturnTypes = ReturnTypes.Code) As String
         Dim strValue As String = ""
         Try
             If _dtvView Is Nothing Then LoadData(typConnection)

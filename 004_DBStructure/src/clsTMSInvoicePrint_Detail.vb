@@ -358,7 +358,7 @@ Public Class clsTMSInvoicePrint_Detail
             ' A value of 1 in column 10 of the debtor's PAYMENT_DETAIL entry marks the debtor as
             ' financed. That switches the last page to FinancedMessage when financial messages are
             ' on.
-            If CInt(Val(_typConnection.prmParameters.GetParamID("PAYMENT_DETAIL", EnumSearchType.Likeness, _typDebtor.PaymentDetailID, 10))) = 1 Then
+            If CInt(Val(_typConnection.prmParameters.GetParamID("PAYMENT_DETAIL", SearchParam_Types.ID, _typDebtor.PaymentDetailID, 10))) = 1 Then
                 _bFinanced = True
             End If
             _typTerms = _typConnection.prmParameters.GetParamClass("TRADING_TERMS", _typDebtor.TermsID)
@@ -373,12 +373,12 @@ Public Class clsTMSInvoicePrint_Detail
             End If
 
             'set use financials
-            If CLng(Val(clsConsign.GetValue("USE_FINANCIAL_MESSAGE", 1))) = clsYesNoVar.GetValue(typConnection, LANTAVIA.Enums.YesNoType.YES, LANTAVIA.Enums.ReturnTypes.NumericValue) Then
+            If CLng(Val(clsConsign.GetValue("USE_FINANCIAL_MESSAGE", 1))) = clsYesNoVar.GetValue(typConnection, LANTAVIA.Enums.YesNoType.YES, LANTAVIA.Enums.ReturnTypes.ID) Then
                 _bUseFinMess = True
             End If
 
             'set use remittance detail
-            If CLng(Val(clsConsign.GetValue("NO_REMITTANCE_DETAILS", 1))) = clsYesNoVar.GetValue(typConnection, LANTAVIA.Enums.YesNoType.YES, LANTAVIA.Enums.ReturnTypes.NumericValue) Then
+            If CLng(Val(clsConsign.GetValue("NO_REMITTANCE_DETAILS", 1))) = clsYesNoVar.GetValue(typConnection, LANTAVIA.Enums.YesNoType.YES, LANTAVIA.Enums.ReturnTypes.ID) Then
                 ' The option is negative: Yes turns remittance details off.
                 _bUseRemitDetails = False
             Else
@@ -386,7 +386,7 @@ Public Class clsTMSInvoicePrint_Detail
             End If
 
             'set use trading name
-            If CLng(Val(clsConsign.GetValue("USE_TRADING_NAME", 1))) = clsYesNoVar.GetValue(typConnection, LANTAVIA.Enums.YesNoType.YES, LANTAVIA.Enums.ReturnTypes.NumericValue) Then
+            If CLng(Val(clsConsign.GetValue("USE_TRADING_NAME", 1))) = clsYesNoVar.GetValue(typConnection, LANTAVIA.Enums.YesNoType.YES, LANTAVIA.Enums.ReturnTypes.ID) Then
                 _bUseTradingName = True
             End If
 
@@ -440,7 +440,7 @@ Public Class clsTMSInvoicePrint_Detail
 
             ' A manual customer address on the consignment replaces the invoice customer's name
             ' and address.
-            If _typConsignment.CustomerManAddress = LANTAVIAYesNoEnum.Yes Then
+            If _typConsignment.CustomerManAddress = YesNoType.Yes Then
                 sName = _typConsignment.CustomerName.ToUpper
                 sAddress = _typConsignment.CustomerAddress.ToUpper
             Else
@@ -1813,7 +1813,7 @@ Public Class clsTMSInvoicePrint_Detail
             If dteFrom.Year > 1 Then sSQL &= " AND [TransactionDate] >= " & _typConnection.dbcConnector.Date2SQL(dteFrom)
             ' When an ID is given, credit-type documents that reference it are left out.
             If lExistID > 0 Then
-                lCRDocTypeID = _typConnection.prmParameters.GetParamID("DOCUMENT_REF_TYPE", EnumSearchType.Exact, EnumDocumentRefType.Credit, 6)
+                lCRDocTypeID = _typConnection.prmParameters.GetParamID("DOCUMENT_REF_TYPE", SearchParam_Types.NumField1, eDocumentReferenceType.Credit, 6)
                 sSQL &= " AND ID NOT IN( SELECT ID FROM [FMS_DebtorTransaction] WHERE "
                 sSQL &= " [DocumentReferenceID] = " & lExistID
                 sSQL &= " AND [DocumentTypeID] = " & lCRDocTypeID

@@ -203,7 +203,7 @@ Partial Public Class clsTMSPOD
                         dictGUID.Add(CLng(rowData.Item("ConsignmentID")), Guid.NewGuid())
                     End If
 
-                    bStatus = clsEvent.CreateConsignmentEvent(eEventType.Delivered, CLng(rowData.Item("ConsignmentID")), CLng(rowData.Item("CNItemLineID")),
+                    bStatus = clsEvent.CreateConsignmentEvent(eEventType.DeliveryCompleted, CLng(rowData.Item("ConsignmentID")), CLng(rowData.Item("CNItemLineID")),
                                                               CLng(rowData.Item("ManifestID")), dictGUID(CLng(rowData.Item("ConsignmentID"))),
                                                               typConnection, typConnection.dbcConnector.IsInTransaction(), 0, 0)
                     clsPOD_CNItemLine.InsertTMS_POD_CNItemLine(trow_CNItemLine, typConnection)

@@ -44,7 +44,7 @@ Partial Public Class clsTMSPOD
                 Dim dsData As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
                 If typConnection.dbcConnector.DatasetIsEmpty(dsData) <> TrueFalseErrorType.Is_Empty Then
                     For Each drRow As DataRow In dsData.Tables(0).Rows
-                        Dim consEC As LANTAVIA.Entities.cls_TMS_ConsignmentExtraCharges = ClientSpecificInterface.clsConsignmentExtraCharge.Populate_TMS_ConsignmentExtraCharges(drRow, typConnection)
+                        Dim consEC As LANTAVIA.Entities.cls_TMS_ConsignmentExtraCharges = DBStructure.clsConsignmentExtraCharge.Populate_TMS_ConsignmentExtraCharges(drRow, typConnection)
                         ' Once a save fails, later rows are not saved and the method returns
                         ' False. bRepriceConsignment is set for every attempted save, whether or
                         ' not it succeeded.

@@ -28,9 +28,9 @@ Partial Public Class clsTMSPOD
             sbSQL.AppendLine("DECLARE @ConsignmentID AS Bigint")
             ' The depot location type and status IDs are resolved here and embedded as literals,
             ' so the batch needs no further lookups.
-            sbSQL.AppendLine("SET @DepotLocationID = " & clsParamVar.GetID(typConnection, "TRACKING_LOCATION", 3, ReturnTypes.Credit))
-            sbSQL.AppendLine("SET @DeliveredID = " & clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", CInt(eConsignOperStatus.Delivered), ReturnTypes.Credit))
-            sbSQL.AppendLine("SET @PODID = " & clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", CInt(eConsignOperStatus.POD), ReturnTypes.Credit))
+            sbSQL.AppendLine("SET @DepotLocationID = " & clsParamVar.GetID(typConnection, "TRACKING_LOCATION", 3, ReturnTypes.NumField1))
+            sbSQL.AppendLine("SET @DeliveredID = " & clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", CInt(eConsignOperStatus.Delivered), ReturnTypes.NumField1))
+            sbSQL.AppendLine("SET @PODID = " & clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", CInt(eConsignOperStatus.POD), ReturnTypes.NumField1))
 
             sbSQL.AppendLine("INSERT INTO @Consignments")
             sbSQL.AppendLine("SELECT ConsignmentID, IsSplit FROM")
@@ -277,13 +277,13 @@ Partial Public Class clsTMSPOD
 
                     ' A scan log is written for every row, including removed ones, with warehouse
                     ' and depot set to 0.
-                    bOK = InsertBarcodeScanLog(New cls_BarcodeScanLog() With {.Barcode = row("Barcode"), .ScanDate = Date.Now, .UserID = lPodUserID, .WarehouseID = 0, .DepotID = 0, .ManifestID = row("ManifestID"), .ScanActionID = clsParamVar.GetID(typConnection, "BARCODE_SCAN_ACTION", CInt(eBarcodeScanAction.iTrackingDelivered), ReturnTypes.Credit)}, typConnection, typConnection.dbcConnector.IsInTransaction)
+                    bOK = InsertBarcodeScanLog(New cls_BarcodeScanLog() With {.Barcode = row("Barcode"), .ScanDate = Date.Now, .UserID = lPodUserID, .WarehouseID = 0, .DepotID = 0, .ManifestID = row("ManifestID"), .ScanActionID = clsParamVar.GetID(typConnection, "BARCODE_SCAN_ACTION", CInt(eBarcodeScanAction.iTrackingDelivered), ReturnTypes.NumField1)}, typConnection, typConnection.dbcConnector.IsInTransaction)
 
                 End If
 
                 If bOK Then
 
-                    clsEvent.CreateConsignmentEvent(eEventType.ItemDelivered, CLng(row("ConsignmentID")), CLng(row("CNItemLineID")), CLng(row("ManifestID")), gNonDelGuidGroup, typConnection, typConnection.dbcConnector.IsInTransaction)
+                    clsEvent.CreateConsignmentEvent(eEventType.DeliveryCompleted, CLng(row("ConsignmentID")), CLng(row("CNItemLineID")), CLng(row("ManifestID")), gNonDelGuidGroup, typConnection, typConnection.dbcConnector.IsInTransaction)
 
                 End If
 
@@ -404,7 +404,7 @@ Partial Public Class clsTMSPOD
                 ' The location and filename format are read once and cached for the process. An
                 ' empty location causes a fresh lookup on the next call.
                 If _sPODPrintLocation = "" Then
-                    Dim typParam = clsParamVar.GetClass(typConnection, "POD_IMAGE_LOCATION", ReturnTypes.TextField1And2, "PDA_POD")
+                    Dim typParam = clsParamVar.GetClass(typConnection, "POD_IMAGE_LOCATION", ReturnTypes.TextField1, "PDA_POD")
                     _sPODPrintLocation = typParam.TextField1
                     If _sPODPrintLocation <> "" Then
                         ' A trailing backslash is added so the filename can be appended directly.
@@ -519,7 +519,7 @@ Partial Public Class clsTMSPOD
                 strSQL = strSQL & " INNER JOIN [DebtorCommsDetails] [dcd] ON [c].[DebtorID] = [dcd].[DebtorID] "
                 strSQL = strSQL & " INNER JOIN [Param] [p] ON [dcd].[ExportMailingTypeID] = [p].[ID] "
                 strSQL = strSQL & " WHERE [c].[ID] = " & lngconsignmentID
-                strSQL = strSQL & " AND [p].[NumField1] = " & CInt(Param_ExportMailingType.TMS_POD)
+                strSQL = strSQL & " AND [p].[NumField1] = " & CInt(EnumEmailAndExportType.Consignment_POD)
 
                 Dim ds As DataSet = typConnection.dbcConnector.GetDataSet(strSQL)
                 If typConnection.dbcConnector.DatasetIsEmpty(ds) <> LANTAVIA.Enums.TrueFalseErrorType.False Then

@@ -43,7 +43,7 @@ Partial Public Class clsTMSPOD
 
             ' In this param class, Description holds the sender address and TextField1 holds the
             ' alert type passed to clsMail.
-            typEmailSetup = typConnection.prmParameters.GetParamClass("EMAIL_SETUP", SearchParam_SortByTypes.Sort_ByTextField1, lngEmailType)
+            typEmailSetup = typConnection.prmParameters.GetParamClass("EMAIL_SETUP", SearchParam_SortByTypes.TextField1, lngEmailType)
             strSenderFromEmailAddress = typEmailSetup.Description
             strTypeofAlerts = typEmailSetup.TextField1
 
@@ -386,7 +386,7 @@ Partial Public Class clsTMSPOD
             ' When SHOW_DIRECT_AS_TWO_RECORDS is Yes, only DeliveryTail, Direct and PickUp lines
             ' are returned. Otherwise every line of the consignment on this manifest is returned.
             If _typConsignmentDefaults.GetValue_DefaultValue("SHOW_DIRECT_AS_TWO_RECORDS") = clsYesNoVar.Yes(typConnection) Then
-                sbSql &= " AND ManifestType IN (" & ManifestType.DeliveryTail & "," & ManifestType.Direct & "," & ManifestType.PickUp & ")"
+                sbSql &= " AND ManifestType IN (" & e_ManifestType.DeliveryTail & "," & e_ManifestType.DeliverDirect & "," & e_ManifestType.Pickup & ")"
             End If
 
             dst = typConnection.dbcConnector.GetDataSet(sbSql)

@@ -616,7 +616,7 @@ Partial Public Class clsTMSPOD
                 .ScanActionID = clsParamVar.GetID(typConnection,
                                                     "BARCODE_SCAN_ACTION",
                                                     eAction,
-                                                    ReturnTypes.Value,
+                                                    ReturnTypes.NumField1,
                                                     False)
             End With
 

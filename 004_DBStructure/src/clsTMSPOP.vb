@@ -555,7 +555,7 @@ Public Class clsTMSPOP
                                 If blnFirstLineAction Then
                                     'Event and barcode scans for package 
                                     Call clsTransportPackage.CreateBarcodeScanLogs(typConnection, typTMS_POP.TransportPackageID, eBarcodeScanAction.DelPerformed, typTMS_POP.ManifestID, lThisUserID)
-                                    Call clsEvent.CreateTransportPackageConsignmentEvents(eEventType.ConsignmentDelPerformed, typTMS_POP.TransportPackageID, typTMS_POP.ManifestID, typConnection, typConnection.dbcConnector.IsInTransaction)
+                                    Call clsEvent.CreateTransportPackageConsignmentEvents(eEventType.DeliveryCompleted, typTMS_POP.TransportPackageID, typTMS_POP.ManifestID, typConnection, typConnection.dbcConnector.IsInTransaction)
 
                                 End If
                             Else 'Consignment pickup
@@ -576,7 +576,7 @@ Public Class clsTMSPOP
                                 If Not dicEventGUIDsByConsignmentID.ContainsKey(typTMS_POP.ConsignmentID) Then
                                     dicEventGUIDsByConsignmentID.Add(typTMS_POP.ConsignmentID, Guid.NewGuid)
                                 End If
-                                Call clsEvent.CreateConsignmentEvent(eEventType.DeliveryPerformed, typTMS_POP.ConsignmentID, typTMSPopCNItemLine.CNItemLineID, typTMS_POP.ManifestID, dicEventGUIDsByConsignmentID(typTMS_POP.ConsignmentID), typConnection, typConnection.dbcConnector.IsInTransaction, typTMSPopCNItemLine.ManifestLineID, 0)
+                                Call clsEvent.CreateConsignmentEvent(eEventType.DeliveryCompleted, typTMS_POP.ConsignmentID, typTMSPopCNItemLine.CNItemLineID, typTMS_POP.ManifestID, dicEventGUIDsByConsignmentID(typTMS_POP.ConsignmentID), typConnection, typConnection.dbcConnector.IsInTransaction, typTMSPopCNItemLine.ManifestLineID, 0)
 
                                 ' The consignment is read again after the scans and events, so
                                 ' StockOrderID comes from the current row rather than the copy
@@ -609,7 +609,7 @@ Public Class clsTMSPOP
                             If typTMS_POP.TransportPackageID > 0 Then
                                 'Event and barcode scans for package    
                                 Call clsTransportPackage.CreateBarcodeScanLogs(typConnection, typTMS_POP.TransportPackageID, eBarcodeScanAction.NotPickedUp, typTMS_POP.ManifestID, lThisUserID)
-                                Call clsEvent.CreateTransportPackageConsignmentEvents(eEventType.ConsignPickupNotPerformed, typTMS_POP.TransportPackageID, typTMS_POP.ManifestID, typConnection, typConnection.dbcConnector.IsInTransaction)
+                                Call clsEvent.CreateTransportPackageConsignmentEvents(eEventType.UnableToPickup, typTMS_POP.TransportPackageID, typTMS_POP.ManifestID, typConnection, typConnection.dbcConnector.IsInTransaction)
 
                             Else
                                 If typTMSPopCNItemLine.CNItemLineID > 0 Then
@@ -621,7 +621,7 @@ Public Class clsTMSPOP
                                 If Not dicEventGUIDsByConsignmentID.ContainsKey(typTMS_POP.ConsignmentID) Then
                                     dicEventGUIDsByConsignmentID.Add(typTMS_POP.ConsignmentID, Guid.NewGuid)
                                 End If
-                                Call clsEvent.CreateConsignmentEvent(eEventType.ConsignPickupNotPerformed, typTMS_POP.ConsignmentID, typTMSPopCNItemLine.CNItemLineID, typTMS_POP.ManifestID, dicEventGUIDsByConsignmentID(typTMS_POP.ConsignmentID), typConnection, typConnection.dbcConnector.IsInTransaction, typTMSPopCNItemLine.ManifestLineID, 0)
+                                Call clsEvent.CreateConsignmentEvent(eEventType.UnableToPickup, typTMS_POP.ConsignmentID, typTMSPopCNItemLine.CNItemLineID, typTMS_POP.ManifestID, dicEventGUIDsByConsignmentID(typTMS_POP.ConsignmentID), typConnection, typConnection.dbcConnector.IsInTransaction, typTMSPopCNItemLine.ManifestLineID, 0)
 
                                 ' With DISALLOW_CONSIGNMENT_REATTEMPT set to Yes, a failed pickup
                                 ' closes the consignment as NotPickedUp with NoCharge. It is also
@@ -763,7 +763,7 @@ Public Class clsTMSPOP
                 .ManifestID = lManifestID
                 ' The scan action ID comes from the BARCODE_SCAN_ACTION parameter list, keyed by
                 ' the enum's integer value.
-                .ScanActionID = clsParamVar.GetID(typConnection, "BARCODE_SCAN_ACTION", CInt(eAction), ReturnTypes.Long_, False)
+                .ScanActionID = clsParamVar.GetID(typConnection, "BARCODE_SCAN_ACTION", CInt(eAction), ReturnTypes.NumField1, False)
             End With
         Catch Exc As Exception
             Call typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, Exc, MsgBoxStyle.Critical)

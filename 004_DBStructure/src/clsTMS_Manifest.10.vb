@@ -23,7 +23,7 @@ Partial Public Class clsTMS_Manifest
             ' Nothing to update counts as success, so callers carry on.
             If typManifest.ID = 0 OrElse typManifest._UpdateDocumentDeliveryDates = False Then Return True
             ' Completed manifests are never redated.
-            If typManifest.StatusID = clsParamVar.GetID(typConnection, "MANIFEST_STATUS", -1, ReturnTypes.ManifestStatus_Completed, False) Then
+            If typManifest.StatusID = clsParamVar.GetID(typConnection, "MANIFEST_STATUS", -1, ReturnTypes.NumField1, False) Then
                 Return True
             Else
                 strSQL = String.Empty
@@ -56,7 +56,7 @@ Partial Public Class clsTMS_Manifest
                         If Not dicPreDelivery.Keys.Contains(objDR("ConsignmentID")) Then
                             ' With actual pickup/delivery dates in use, the consignment keeps its
                             ' own date. It gets the current time only when it has none.
-                            If _typConsignmentDefaults.GetValue_DefaultValue("USE_ACTUAL_PICKUP_DELIVERY_DATES") = Val(clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.ShortDescription)) Then
+                            If _typConsignmentDefaults.GetValue_DefaultValue("USE_ACTUAL_PICKUP_DELIVERY_DATES") = Val(clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.ID)) Then
                                 If Not IsDBNull(objDR("ConsignmentDeliveryDate")) Then
                                     dicPreDelivery.Add(objDR("ConsignmentID"), objDR("ConsignmentDeliveryDate"))
                                 Else

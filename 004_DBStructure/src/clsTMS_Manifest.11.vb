@@ -132,13 +132,13 @@ Partial Public Class clsTMS_Manifest
             If bDoNotValidate Then
                 lRecordLockTypeID = typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE",
                                                                            SearchParam_Types.RecordLockTypes,
-                                                                           e_RecordLockTypes.Manifest,
+                                                                           eRecordLockType.Manifest,
                                                                            SearchParam_SortByTypes.ID)
                 'UnLock the manifest
                 sSQL = "DELETE FROM RecordLock WHERE RefTypeID = " & lRecordLockTypeID & " AND ReferenceID = " & lManifestID
                 typConnection.dbcConnector.ExecSQL(sSQL)
                 sSQL = "DELETE FROM RecordLock "
-                sSQL &= " WHERE RefTypeID = " & clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", CInt(e_RecordLockTypes.ManifestFleet), ReturnTypes.ID, False)
+                sSQL &= " WHERE RefTypeID = " & clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", CInt(eRecordLockType.ManifestFleet), ReturnTypes.ID, False)
                 sSQL &= String.Format(" AND ReferenceID IN(SELECT FleetID FROM TMS_ManifestFleet WHERE ManifestID = {0})", lManifestID)
                 typConnection.dbcConnector.ExecSQL(sSQL)
 
@@ -255,7 +255,7 @@ Partial Public Class clsTMS_Manifest
                 ' Every vehicle attached to the manifest is set to On Road in the same
                 ' transaction.
                 lInTransitStatus = clsParamVar.GetID(typConnection, "VEHICLE_STATUS",
-                                               e_VehicleStatus.OnRoad, ReturnTypes.ID)
+                                               eFleetStatus.OnRoad, ReturnTypes.ID)
                 sSQL = " UPDATE [Fleet] "
                 sSQL &= " SET [FleetStatusID] = " & lInTransitStatus & vbNewLine
                 sSQL &= " FROM TMS_ManifestFleet "
@@ -376,7 +376,7 @@ Partial Public Class clsTMS_Manifest
         Try
 
             sSQL = "SELECT * FROM RecordLock "
-            sSQL &= " WHERE RefTypeID = " & clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", CInt(e_RecordLockTypes.ManifestFleet), ReturnTypes.ID, False)
+            sSQL &= " WHERE RefTypeID = " & clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", CInt(eRecordLockType.ManifestFleet), ReturnTypes.ID, False)
             sSQL &= String.Format(" AND ReferenceID IN(SELECT FleetID FROM TMS_ManifestFleet WHERE ManifestID = {0})", lManifestID)
 
             datRecords = typConnection.dbcConnector.GetDataSet(sSQL)
@@ -442,7 +442,7 @@ Partial Public Class clsTMS_Manifest
         Dim sCurrentStatus As String
 
         Try
-            sCurrentStatus = clsParamVar.GetValue(typConnection, "MANIFEST_STATUS", ReturnTypes.ID, e_ManifestStatus.ManifestInTransit, ReturnTypes.Text, False,
+            sCurrentStatus = clsParamVar.GetValue(typConnection, "MANIFEST_STATUS", ReturnTypes.ID, e_ManifestStatus.ManifestInTransit, ReturnTypes.Description, False,
                                                                 False)
 
             ' Any setting other than No, including an empty value, requires a vehicle type.
@@ -473,7 +473,7 @@ Partial Public Class clsTMS_Manifest
 
             ' With ALWAYS_REQUIRE_FLEET set to Yes, a fleet is required even for subcontracted
             ' manifests. Otherwise only a manifest without a subcontractor must have one.
-            If (_typManifestDefaults.GetValue_DefaultValue("ALWAYS_REQUIRE_FLEET") = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.Value)) AndAlso
+            If (_typManifestDefaults.GetValue_DefaultValue("ALWAYS_REQUIRE_FLEET") = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.ID)) AndAlso
                 Not HaveFleet(typManifest, typConnection) Then
                 typConnection.chlHandler.MLMsg_Handler("frmTMS_Manifest_97", MsgBoxStyle.Exclamation, sCurrentStatus)
                 Return False
@@ -490,7 +490,7 @@ Partial Public Class clsTMS_Manifest
             ' empty query result reads as available.
             If Not CheckFleetAvailability(typManifest, typConnection) Then
                 typConnection.chlHandler.MLMsg_Handler("frmTMS_Manifest_33", MsgBoxStyle.Exclamation, clsParamVar.GetValue(typConnection, "MANIFEST_STATUS",
-                                                                ReturnTypes.ID, e_ManifestStatus.ManifestInTransit, ReturnTypes.Text,
+                                                                ReturnTypes.ID, e_ManifestStatus.ManifestInTransit, ReturnTypes.Description,
                                                                 False,
                                                                 False))
                 Return False
@@ -553,7 +553,7 @@ Partial Public Class clsTMS_Manifest
             sSQL = "SELECT TOP 1 Fleet.FleetNo FROM TMS_ManifestFleet "
             sSQL &= " INNER JOIN Fleet ON Fleet.ID = TMS_ManifestFleet.FleetID "
             sSQL &= String.Format(" WHERE TMS_ManifestFleet.ManifestID = {0}", typManifest.ID)
-            sSQL &= String.Format(" AND FleetStatusID <> {0}", clsParamVar.GetID(typConnection, "VEHICLE_STATUS", e_VehicleStatus.Available, ReturnTypes.ID))
+            sSQL &= String.Format(" AND FleetStatusID <> {0}", clsParamVar.GetID(typConnection, "VEHICLE_STATUS", eFleetStatus.Available, ReturnTypes.ID))
 
             datRecords = typConnection.dbcConnector.GetDataSet(sSQL)
 

@@ -7,7 +7,6 @@ Imports LANTAVIA.Entities
 Imports DBStructure.clsTMS_FleetTracking
 Partial Public Class clsTMS_Manifest
     Implements AdvancedTextBox.iGetDetails
-    Private Shared _typManifestDefaults As clsDefaultValueVar
 
 
     Private Shared Function ValidateCustomerOrderStatus(lManifestID As Long, sManifestNo As String, typConnection As LANTAVIA.Interfaces.IConnectionVars) As Boolean
@@ -304,7 +303,7 @@ Partial Public Class clsTMS_Manifest
                     Return False
             End Select
 
-            Dim lRecordLockRefType_ID As Long = typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", LANTAVIA.Enums.SearchParam_Types.AllTypes, enumRecordLockType.clsTMS_Manifest, LANTAVIA.Enums.SearchParam_SortByTypes.ID)
+            Dim lRecordLockRefType_ID As Long = typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", LANTAVIA.Enums.SearchParam_Types.AllTypes, eRecordLockType.clsTMS_Manifest, LANTAVIA.Enums.SearchParam_SortByTypes.ID)
             ' This deletes every lock on this manifest, whoever holds it, so the update that
             ' follows is not blocked.
             sSql = "DELETE FROM RecordLock WHERE RefTypeID = " & lRecordLockRefType_ID & " AND ReferenceID = " & lManifestID

@@ -375,7 +375,7 @@ Partial Public Class clsTMS_Manifest
             ' SELECT returns the ID from whichever branch ran.
             strSQL.AppendLine("DECLARE @NewID As BIGINT")
             strSQL.AppendLine($" SELECT TOP 1 @NewID=ID FROM TMS_ConsignmentPlanning WHERE ConsignmentID = {lConsignmentID} AND CNItemLineID = {lCNItemLineID} AND TransportPackageID = {lTransportPackageID} ")
-            strSQL.AppendLine($" AND InActualFlag = 1 And OutActualFlag=0 And LocationReferenceTypeID = {clsParamVar.GetID(typConnection, "TRACKING_LOCATION", e_TrackingLocationType.Depot)} ")
+            strSQL.AppendLine($" AND InActualFlag = 1 And OutActualFlag=0 And LocationReferenceTypeID = {clsParamVar.GetID(typConnection, "TRACKING_LOCATION", e_TrackingLocation.Depot)} ")
             strSQL.AppendLine($" AND LocationReferenceID = {lFromDepotID}")
             strSQL.AppendLine(" IF ISNULL(@NewID,0) = 0 ")
             strSQL.AppendLine(" BEGIN ")
@@ -384,7 +384,7 @@ Partial Public Class clsTMS_Manifest
             ' is closed as received, not only the one at this depot.
             strSQL.AppendLine($"   , InActualFlag = 1, OutActualFlag = 1, InProposedFlag = 0, OutProposedFlag = 0  WHERE ConsignmentID = {lConsignmentID} And CNItemLineID = {lCNItemLineID} AND TransportPackageID = {lTransportPackageID}")
             strSQL.AppendLine($"    SET @NewID = (SELECT TOP 1 ID FROM TMS_ConsignmentPlanning WHERE ConsignmentID = {lConsignmentID} And CNItemLineID = {lCNItemLineID} AND TransportPackageID = {lTransportPackageID} ")
-            strSQL.AppendLine($"    And LocationReferenceTypeID = {clsParamVar.GetID(typConnection, "TRACKING_LOCATION", e_TrackingLocationType.Depot)} ")
+            strSQL.AppendLine($"    And LocationReferenceTypeID = {clsParamVar.GetID(typConnection, "TRACKING_LOCATION", e_TrackingLocation.Depot)} ")
             strSQL.AppendLine($"    And LocationReferenceID = {lFromDepotID})")
             strSQL.AppendLine($"    IF ISNULL(@NewID,0) > 0 ")
             strSQL.AppendLine($"    BEGIN")
@@ -393,7 +393,7 @@ Partial Public Class clsTMS_Manifest
             strSQL.AppendLine($"    ELSE")
             strSQL.AppendLine($"    BEGIN")
             strSQL.AppendLine($"     INSERT INTO TMS_ConsignmentPlanning(ConsignmentID, CNItemLineID, LocationReferenceTypeID, LocationReferenceID, InActualFlag, StatusID, TransportPackageID)")
-            strSQL.AppendLine($"    VALUES({lConsignmentID}, {lCNItemLineID}, {clsParamVar.GetID(typConnection, "TRACKING_LOCATION", e_TrackingLocationType.Depot)}")
+            strSQL.AppendLine($"    VALUES({lConsignmentID}, {lCNItemLineID}, {clsParamVar.GetID(typConnection, "TRACKING_LOCATION", e_TrackingLocation.Depot)}")
             strSQL.AppendLine($"     , {lFromDepotID}, 1, {clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.Scheduled)}, {lTransportPackageID})")
             strSQL.AppendLine($"     SET @NewID = @@IDENTITY")
             strSQL.AppendLine($"    END")

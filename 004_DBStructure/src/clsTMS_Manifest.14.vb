@@ -61,12 +61,12 @@ Partial Public Class clsTMS_Manifest
             End If
             typManifest = GetTMS_Manifest(iTrackingID, typConnection, True)
             Dim lManOldStatusID As Long = typManifest.StatusID
-            Select Case clsParamVar.GetEnum(typConnection, "MANIFEST_STATUS", typManifest.StatusID, ReturnTypes.DBValue, False)
+            Select Case clsParamVar.GetEnum(typConnection, "MANIFEST_STATUS", typManifest.StatusID, ReturnTypes.NumField1, False)
                 Case e_ManifestStatus.Open, e_ManifestStatus.Closed
                     Dim strstatus As String = ""
                     Dim strUpdatedBy As String = ""
 
-                    strstatus = clsParamVar.GetValue(typConnection, "MANIFEST_STATUS", ReturnTypes.ID, typManifest.StatusID, ReturnTypes.txtValue, False, False)
+                    strstatus = clsParamVar.GetValue(typConnection, "MANIFEST_STATUS", ReturnTypes.ID, typManifest.StatusID, ReturnTypes.NumField1, False, False)
                     strUpdatedBy = clsUser.GetUserUName(rowManifestQueue("UserID"), typConnection)
                     'fail: cannot scan into a manifest that is not in transit. 
                     typConnection.chlHandler.Err_Handler(MethodInfo.GetCurrentMethod.Name, typConnection.chlHandler.GetMLMessage("clsTMS_Manifest_6", New String() {typManifest.ManifestNumber, strstatus, strUpdatedBy}), MsgBoxStyle.Critical)
@@ -114,7 +114,7 @@ Partial Public Class clsTMS_Manifest
                     typScan = Populate_BarcodeScanLog(dsScanLog, typConnection, lngScanIndex)
                     ' Only the ScanOn action takes the add path. Every other scan action is
                     ' treated as delivery into the depot.
-                    to_add = typScan.ScanActionID = clsParamVar.GetID(typConnection, "BARCODE_SCAN_ACTION", e_ManifestQueueAction.ScanOn, ReturnTypes.DBValue, False)
+                    to_add = typScan.ScanActionID = clsParamVar.GetID(typConnection, "BARCODE_SCAN_ACTION", e_ManifestQueueAction.ScanOn, ReturnTypes.NumField1, False)
                     ' CN Line and package are currently bound together 
 
                     rowManifestLine = GetManifestLineDataRow(typScan.Barcode, iTrackingID, typConnection, typScan.TransportPackageID)
@@ -197,7 +197,7 @@ Partial Public Class clsTMS_Manifest
 
                                 ' Lines already scanned into a depot or onto a stage are delivered
                                 ' on their own manifest to that manifest's depot.
-                                If vwNewManifestLines(0)("StatusID") = clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.ScanIntoDepot, ReturnTypes.DBValue, False) OrElse vwNewManifestLines(0)("StatusID") = clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.ScanOntoStage, ReturnTypes.DBValue, False) Then
+                                If vwNewManifestLines(0)("StatusID") = clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.ScanIntoDepot, ReturnTypes.NumField1, False) OrElse vwNewManifestLines(0)("StatusID") = clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.ScanOntoStage, ReturnTypes.NumField1, False) Then
                                     bIsSplit = vwNewManifestLines(0)("CNItemLineID") > 0
                                     DeliverManifestLine(vwNewManifestLines(0)("ManifestLineID"), vwNewManifestLines(0)("ConsignmentID"), typConnection, Val(vwNewManifestLines(0)("FreightTypeID").ToString()), typTracking, vwNewManifestLines(0)("ToDepotID"), bIsSplit)
                                     ' bSameToDepot is only set when the depots differ. When the
@@ -289,9 +289,9 @@ Partial Public Class clsTMS_Manifest
                         ' No Line Dilivered Audit Log will be added if only one line needs to be delivered
                         If rowManifestLine IsNot Nothing Then
                             If typScan.TransportPackageID > 0 Then
-                                clsEvent.CreateTransportPackageConsignmentEvents(eEventType.DeliveredToDepot, typScan.TransportPackageID, iTrackingID, typConnection, False)
+                                clsEvent.CreateTransportPackageConsignmentEvents(eEventType.ScannedIntoDepot, typScan.TransportPackageID, iTrackingID, typConnection, False)
                             Else
-                                clsEvent.CreateConsignmentEvent(eEventType.DeliveredToDepot, rowManifestLine("ConsignmentID"), rowManifestLine("CNItemLineID"), iTrackingID, gNewParentCNScanId, typConnection, False, 0, 0)
+                                clsEvent.CreateConsignmentEvent(eEventType.ScannedIntoDepot, rowManifestLine("ConsignmentID"), rowManifestLine("CNItemLineID"), iTrackingID, gNewParentCNScanId, typConnection, False, 0, 0)
                             End If
 
                             If typScan.TransportPackageID > 0 Then
@@ -355,7 +355,7 @@ Partial Public Class clsTMS_Manifest
 
 
             typManifestLine = clsManifestLine.GetTMS_ManifestLine(lManifestLineID, typConnection)
-            Select Case clsParamVar.GetEnum(typConnection, "TRACKING_STATUS", typManifestLine.LineStatusID, ReturnTypes.DBValue, False)
+            Select Case clsParamVar.GetEnum(typConnection, "TRACKING_STATUS", typManifestLine.LineStatusID, ReturnTypes.NumField1, False)
                 ' Lines still loaded, in transit or at an unmatched stage pass through
                 ' ScanIntoDepot before being set to Delivered.
                 Case e_TrackingStatus.Loaded, e_TrackingStatus.InTransit, e_TrackingStatus.OnStageAtDepot, e_TrackingStatus.ScanIntoDepotNM, e_TrackingStatus.ScanOntoStageNM

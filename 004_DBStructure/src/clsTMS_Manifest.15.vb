@@ -61,7 +61,7 @@ Partial Public Class clsTMS_Manifest
 
                             If drConsignment.Item("IsSplit") <> YesNoType.Yes OrElse blnConsignmentOnManifest Then
                                 Dim nStatusID As Integer = clsParamVar.GetEnum(typConnection, "CONSIGN_OPER_STATUS",
-                                    CLng(drConsignment.Item("PhysicalStatusID")), ReturnTypes.ParamEnum, False)
+                                    CLng(drConsignment.Item("PhysicalStatusID")), ReturnTypes.NumField1, False)
                                 ' Only these three in-progress statuses advance to
                                 ' AtDeliveryPoint. Any other status is left as it is.
                                 Select Case nStatusID
@@ -178,7 +178,7 @@ Partial Public Class clsTMS_Manifest
 
             ' Val compares both values as numbers rather than as text.
             If Val(_typManifestDefaults.GetValue("EMAILALERT_UNSCANNED_CONSIGNMENTS", EnumReturnValue.Value)) =
-                Val(clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.ReturnValue)) Then
+                Val(clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.ID)) Then
 
                 Using clsEmail = New clsEmailLog.ManifestNonScannedAlert(typConnection)
                     clsEmail.EmailConsignmentNonScannedAlert(lManifestID)
@@ -202,7 +202,7 @@ Partial Public Class clsTMS_Manifest
             If _typManifestDefaults Is Nothing Then _typManifestDefaults = New clsDefaultValueVar(typConnection, "MANIFEST")
 
             If Val(_typManifestDefaults.GetValue("EMAIL_CONSIGNMENT_AUDITLOG", EnumReturnValue.Value)) =
-                Val(clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.ReturnValue)) Then
+                Val(clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.ID)) Then
 
                 Using clsEmail = New clsEmailLog.ConsignmentAuditLog(typConnection)
                     clsEmail.EmailConsignmentAuditLog(lManifestQueueID)
@@ -369,7 +369,7 @@ Partial Public Class clsTMS_Manifest
                                                      typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                             Return False
                         Case Else
-                            Dim nStatus = clsParamVar.GetEnum(typConnection, "CONSIGN_OPER_STATUS", CLng(dsCN.Tables(0).Rows(0).Item("PhysicalStatusID")), ReturnTypes.ParamEnum, False)
+                            Dim nStatus = clsParamVar.GetEnum(typConnection, "CONSIGN_OPER_STATUS", CLng(dsCN.Tables(0).Rows(0).Item("PhysicalStatusID")), ReturnTypes.NumField1, False)
                             ' At delivery point, only the status goes back. In-progress statuses
                             ' get the full rollback, and any other status keeps its status.
                             Select Case nStatus
@@ -423,9 +423,9 @@ Partial Public Class clsTMS_Manifest
                         ' AtDriverStock, otherwise to InputAtDepot. The POD link is cleared in
                         ' both cases.
                         strSQL = "UPDATE TMS_Consignment SET PhysicalStatusID = CASE WHEN PickupDepotID <> DeliveryDepotID THEN " & vbNewLine
-                        strSQL &= clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", eConsignOperStatus.AtDriverStock, ReturnTypes.ParamEnum, False) & vbNewLine
+                        strSQL &= clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", eConsignOperStatus.AtDriverStock, ReturnTypes.NumField1, False) & vbNewLine
                         strSQL &= " ELSE " & vbNewLine
-                        strSQL &= clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", eConsignOperStatus.InputAtDepot, ReturnTypes.ParamEnum, False) & vbNewLine
+                        strSQL &= clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", eConsignOperStatus.InputAtDepot, ReturnTypes.NumField1, False) & vbNewLine
                         strSQL &= " END, PODID=0 "
                         strSQL &= " FROM TMS_Consignment WHERE ID = " & lConsignID & vbNewLine & vbNewLine
                         If strCNItems <> "" Then
@@ -443,7 +443,7 @@ Partial Public Class clsTMS_Manifest
                     End If
                     If bMLRevert Then
                         strSQL = "UPDATE TMS_Consignment SET PhysicalStatusID = " & vbNewLine
-                        strSQL &= clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", eConsignOperStatus.AtDriverStock, ReturnTypes.ParamEnum, False) & vbNewLine
+                        strSQL &= clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", eConsignOperStatus.AtDriverStock, ReturnTypes.NumField1, False) & vbNewLine
                         strSQL &= " FROM TMS_Consignment WHERE ID = " & lConsignID & vbNewLine & vbNewLine
                         blnOK = typConnection.dbcConnector.ExecTransaction(strSQL)
                     End If
@@ -451,7 +451,7 @@ Partial Public Class clsTMS_Manifest
                     ' consignment ends at InputAtDepot, because the last update wins.
                     If bParentMLRevert Then
                         strSQL = "UPDATE TMS_Consignment SET PhysicalStatusID = " & vbNewLine
-                        strSQL &= clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", eConsignOperStatus.InputAtDepot, ReturnTypes.ParamEnum, False) & vbNewLine
+                        strSQL &= clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", eConsignOperStatus.InputAtDepot, ReturnTypes.NumField1, False) & vbNewLine
                         strSQL &= " FROM TMS_Consignment WHERE ID = " & lConsignID & vbNewLine & vbNewLine
                         blnOK = typConnection.dbcConnector.ExecTransaction(strSQL)
                     End If

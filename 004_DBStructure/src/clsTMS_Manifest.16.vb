@@ -7,7 +7,7 @@ Imports LANTAVIA.Enums
 Imports LANTAVIA.Interfaces
 Imports LANTAVIA.Interfaces.Business
 Imports LANTAVIA.BusinessLogic.Code.BatchConsignments
-Imports ManageParameters.clsParamVar
+Imports DBStructure.clsParamVar
 
 Partial Public Class clsTMS_Manifest
     Implements iGetDetails
@@ -31,7 +31,7 @@ Partial Public Class clsTMS_Manifest
             Dim lstCnItem As New List(Of Long)
             For Each lPackage As Long In dicPackages.Keys
                 Dim typManifestLine = clsManifestLine.GetTMS_ManifestLine(dicPackages(lPackage), typConnection)
-                If typManifestLine.ManifestType = eManifestType.Outgoing Then
+                If typManifestLine.ManifestType = e_ManifestType.Outbound Then
                     bUndelivered = True
                 End If
                 typPackage = clsTransportPackage.GetTMS_TransportPackage(lPackage, typConnection, False)
@@ -81,7 +81,7 @@ Partial Public Class clsTMS_Manifest
                                     Dim eCnStatus = GetEnum(typConnection, "CONSIGN_OPER_STATUS", datSet.Tables(0).Rows(0).Item("PhysicalStatusID"), ReturnTypes.ID, False)
 
                                     Select Case eCnStatus
-                                        Case eConsignmentOperationalStatus.PickedUp
+                                        Case eConsignOperStatus.PickedUp
                                             bCompletedPicked = True
 
                                     End Select
@@ -91,7 +91,7 @@ Partial Public Class clsTMS_Manifest
                             ' set, NONE overwrites Available.
                             If bCompletedPicked Then
                                 strSql = "UPDATE TMS_Consignment SET PhysicalStatusID = " & cCRLF
-                                strSql &= GetID(typConnection, "CONSIGN_OPER_STATUS", eConsignmentOperationalStatus.Available, ReturnTypes.ID, False) & cCRLF
+                                strSql &= GetID(typConnection, "CONSIGN_OPER_STATUS", eConsignOperStatus.Available, ReturnTypes.ID, False) & cCRLF
                                 strSql &= " FROM TMS_Consignment WHERE ID = " & typLine.ConsignmentID & cCRLF & vbCrLf
                                 If bHasWorked Then bHasWorked = typConnection.dbcConnector.ExecTransaction(strSql)
                             End If
@@ -100,7 +100,7 @@ Partial Public Class clsTMS_Manifest
                             ' consignment status goes back to NONE.
                             If bUndelivered Then
                                 strSql = "UPDATE TMS_Consignment SET PhysicalStatusID = " & cCRLF
-                                strSql &= GetID(typConnection, "CONSIGN_OPER_STATUS", eConsignmentOperationalStatus.NONE, ReturnTypes.ID, False) & cCRLF
+                                strSql &= GetID(typConnection, "CONSIGN_OPER_STATUS", eConsignOperStatus.Entered, ReturnTypes.ID, False) & cCRLF
                                 strSql &= " FROM TMS_Consignment WHERE ID = " & typLine.ConsignmentID & cCRLF & vbCrLf
                                 If bHasWorked Then bHasWorked = typConnection.dbcConnector.ExecTransaction(strSql)
 
@@ -117,7 +117,7 @@ Partial Public Class clsTMS_Manifest
                                 If typLine.CNItemLineID > 0 Then
                                     strSql &= " AND CNItemLineID IN(" & String.Join(",", lstCnItem) & ")"
                                 End If
-                                strSql &= " AND LocationReferenceTypeID = " & GetID(typConnection, "TRACKING_LOCATION", eLocationType.Depot, ReturnTypes.ID, False)
+                                strSql &= " AND LocationReferenceTypeID = " & GetID(typConnection, "TRACKING_LOCATION", e_TrackingLocation.Depot, ReturnTypes.ID, False)
                                 bHasWorked = typConnection.dbcConnector.ExecTransaction(strSql)
                             Else
                                 strSql = "SELECT TMS_Manifest.ToDepotID FROM TMS_Manifest INNER JOIN TMS_ManifestLine ON TMS_ManifestLine.ManifestID = TMS_Manifest.ID WHERE TMS_ManifestLine.ID = " & dicPackages(lPackage)
@@ -127,7 +127,7 @@ Partial Public Class clsTMS_Manifest
                                 If typLine.CNItemLineID > 0 Then
                                     strSql &= " AND CNItemLineID IN(" & String.Join(",", lstCnItem) & ")"
                                 End If
-                                strSql &= " AND LocationReferenceTypeID = " & GetID(typConnection, "TRACKING_LOCATION", eLocationType.Depot, ReturnTypes.ID, False)
+                                strSql &= " AND LocationReferenceTypeID = " & GetID(typConnection, "TRACKING_LOCATION", e_TrackingLocation.Depot, ReturnTypes.ID, False)
                                 strSql &= " AND LocationReferenceID = " & datSet.Tables(0).Rows(0).Item("ToDepotID")
                                 bHasWorked = typConnection.dbcConnector.ExecTransaction(strSql)
                             End If
@@ -426,8 +426,8 @@ Partial Public Class clsTMS_Manifest
                 strSql &= $"    WHERE TMS_ManifestLine.ConsignmentID = {lConsignmentID}"
                 strSql &= $"    AND TMS_ManifestLine.CNItemLineID = {lCNItemLineID}"
                 strSql &= $"          AND TMS_Manifest.FromDepotID <> {typBSL.DepotID}"
-                strSql &= $"    AND TMS_Manifest.StatusID = {ManageParameters.clsParamVar.GetID(typConnection, "MANIFEST_STATUS", eManifestStatus.Active, ReturnTypes.ID, False)}"
-                strSql &= $"    AND TMS_ManifestLine.LineStatusID <> {ManageParameters.clsParamVar.GetID(typConnection, "MANIFEST_STATUS", eManifestStatus.Completed, ReturnTypes.ID, False)}"
+                strSql &= $"    AND TMS_Manifest.StatusID = {DBStructure.clsParamVar.GetID(typConnection, "MANIFEST_STATUS", e_ManifestStatus.Active, ReturnTypes.ID, False)}"
+                strSql &= $"    AND TMS_ManifestLine.LineStatusID <> {DBStructure.clsParamVar.GetID(typConnection, "MANIFEST_STATUS", e_ManifestStatus.Completed, ReturnTypes.ID, False)}"
 
                 typConnection.dbcConnector.ExecSQL(strSql)
             Next

@@ -82,10 +82,10 @@ Partial Public Class clsTMS_Manifest
             strSQL &= "   ,PRV.[LastMovementDate]   = getdate() " & vbCrLf
             ' clsParamVar looks up the status IDs while the string is built, so they go into the
             ' SQL as literal numbers.
-            strSQL &= "   ,PRV.[StatusID] = CASE WHEN PRV.LocationReferenceTypeID = " & clsParamVar.GetID(typConnection, "TRACKING_LOCATION", eTrackingLocationTypes.Manifest, ReturnTypes.ID, False) & " THEN " & vbCrLf
-            strSQL &= "           " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", eTrackingStatus.FIRSTAVAIL, ReturnTypes.ID, False) & vbCrLf
+            strSQL &= "   ,PRV.[StatusID] = CASE WHEN PRV.LocationReferenceTypeID = " & clsParamVar.GetID(typConnection, "TRACKING_LOCATION", e_TrackingLocation.Manifest, ReturnTypes.ID, False) & " THEN " & vbCrLf
+            strSQL &= "           " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.FIRSTAVAIL, ReturnTypes.ID, False) & vbCrLf
             strSQL &= "   ELSE " & vbCrLf
-            strSQL &= "           " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", eTrackingStatus.TASK_COMPLETED_AWAITING_LOADING, ReturnTypes.ID, False) & vbCrLf
+            strSQL &= "           " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.TASK_COMPLETED_AWAITING_LOADING, ReturnTypes.ID, False) & vbCrLf
             strSQL &= "   END" & vbCrLf
             strSQL &= " FROM [TMS_ConsignmentPlanning] AS [PRV] "
             strSQL &= " INNER JOIN [TMS_ManifestLine] AS [MTRK] ON PRV.ID = MTRK.PrevPlanningID "
@@ -144,28 +144,28 @@ Partial Public Class clsTMS_Manifest
             ' status.
             sb.AppendLine("  ,PRV.[StatusID] = CASE WHEN PRV.LocationReferenceTypeID = " & typTrackingParams.PickupLocationID & " THEN ")
             sb.AppendLine("       " & typTrackingParams.PickupStatusID)
-            sb.AppendLine(String.Format("    WHEN PRV.StatusID = {0} THEN ", clsParamVar.GetID(typConnection, "TRACKING_STATUS", eTrackingStatus.TASK_COMPLETED_AWAITING_RETURN, ReturnTypes.ID, False)))
+            sb.AppendLine(String.Format("    WHEN PRV.StatusID = {0} THEN ", clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.TASK_COMPLETED_AWAITING_RETURN, ReturnTypes.ID, False)))
             sb.AppendLine("        PRV.StatusID ")
             ' ManifestType is compared with the eTrackingLocationTypes values directly. VB's &
             ' turns an enum into its number, not its name, whereas status IDs go through
             ' clsParamVar.
-            sb.AppendLine("    WHEN MTRK.ManifestType IN(" & eTrackingLocationTypes.Delivery & "," & eTrackingLocationTypes.Collection & ") THEN ")
+            sb.AppendLine("    WHEN MTRK.ManifestType IN(" & e_TrackingLocation.Delivery & "," & e_TrackingLocation.Collection & ") THEN ")
             sb.AppendLine("       " & typTrackingParams.ReadyStatusID)
 
             ''' Start of DPDEV-775 ''''
 
-            sb.AppendLine("    WHEN MTRK.ManifestType = " & eTrackingLocationTypes.Remove & " THEN ")
-            sb.AppendLine("       " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", eTrackingStatus.DEPOT_RUN_COMPLETED, ReturnTypes.ID, False))
-            sb.AppendLine("    WHEN MTRK.ManifestType = " & eTrackingLocationTypes.Load & " THEN ")
-            sb.AppendLine("       " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", eTrackingStatus.SUB_MANIFEST_LOADED, ReturnTypes.ID, False))
-            sb.AppendLine("    WHEN MTRK.ManifestType = " & eTrackingLocationTypes.Unload & " THEN ")
-            sb.AppendLine("       " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", eTrackingStatus.SUB_MANIFEST_UNLOADED, ReturnTypes.ID, False))
-            sb.AppendLine("    WHEN MTRK.ManifestType = " & eTrackingLocationTypes.Through & " THEN ")
-            sb.AppendLine("       " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", eTrackingStatus.SUB_MANIFEST_THROUGH_COMPLETE, ReturnTypes.ID, False))
+            sb.AppendLine("    WHEN MTRK.ManifestType = " & e_TrackingLocation.Remove & " THEN ")
+            sb.AppendLine("       " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.DEPOT_RUN_COMPLETED, ReturnTypes.ID, False))
+            sb.AppendLine("    WHEN MTRK.ManifestType = " & e_TrackingLocation.Load & " THEN ")
+            sb.AppendLine("       " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.SUB_MANIFEST_LOADED, ReturnTypes.ID, False))
+            sb.AppendLine("    WHEN MTRK.ManifestType = " & e_TrackingLocation.Unload & " THEN ")
+            sb.AppendLine("       " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.SUB_MANIFEST_UNLOADED, ReturnTypes.ID, False))
+            sb.AppendLine("    WHEN MTRK.ManifestType = " & e_TrackingLocation.Through & " THEN ")
+            sb.AppendLine("       " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.SUB_MANIFEST_THROUGH_COMPLETE, ReturnTypes.ID, False))
 
             sb.AppendLine("    WHEN MTRK.LineStatusID = " & typTrackingParams.ActiveStatusID & " THEN ")
             sb.AppendLine("       " & typTrackingParams.ReadyStatusID)
-            sb.AppendLine("    WHEN MTRK.ManifestType IN(" & eTrackingLocationTypes.Deliver & ", " & eTrackingLocationTypes.Runsheet & ", " & eTrackingLocationTypes.Collect & ") THEN ")
+            sb.AppendLine("    WHEN MTRK.ManifestType IN(" & e_TrackingLocation.Deliver & ", " & e_TrackingLocation.Runsheet & ", " & e_TrackingLocation.Collect & ") THEN ")
 
             ''' End of DPDEV-775 ''''
 
@@ -352,7 +352,7 @@ Partial Public Class clsTMS_Manifest
     Public Shared Function GetSQL_SetParentConsignmentPhisicalState(ByVal lstManifestLineID As List(Of Long), ByVal typConnection As IConnectionVars) As String
         Dim strSQL As String
         Try
-            strSQL = " UPDATE TMS_Consignment SET PhysicalStatusID = " & clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", eConsignmentOperationalStatus.UNLOADED_ONPALLET, ReturnTypes.ID, False)
+            strSQL = " UPDATE TMS_Consignment SET PhysicalStatusID = " & clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", eConsignOperStatus.UNLOADED_ONPALLET, ReturnTypes.ID, False)
             strSQL = strSQL & " WHERE TMS_Consignment.ID IN ( " & vbCrLf
             strSQL = strSQL & " SELECT DISTINCT(ParentC.ID) FROM TMS_ManifestLine ML " & vbCrLf
             strSQL = strSQL & " INNER JOIN TMS_Consignment ChildC ON ChildC.ID = ML.ConsignmentID And ChildC.MultiLoadFlag <> 0 AND ML.ID IN (" & String.Join(",", lstManifestLineID) & ") " & vbCrLf

@@ -10,7 +10,7 @@ Imports CentralHandlerLibrary
 
 
 Partial Public Class clsTMS_Manifest
-    Inherits iGetDetails
+    Implements iGetDetails
 
 #Region "Standard Functions"
 
@@ -108,12 +108,12 @@ Partial Public Class clsTMS_Manifest
             ' LastMile line falls through to the plain LastMile branch and gets ProposedDepot. The
             ' first matching WHEN wins, so these branches must stay above that one.
             typSB.Append(" WHEN MTRK.ManifestType = " & e_ManifestType.LastMile & " AND TMS_ConsignmentContainer.DropOffDirectFlag = 1 AND TMS_ConsignmentContainer.ReturnOffsiteTypeID = ")
-            typSB.Append(clsParamVar.GetID(typConnection, clsParamVar.CAT_OFFSITE_TYPE, e_OffsiteType.Offsite))
+            typSB.Append(clsParamVar.GetID(typConnection, clsParamVar.CAT_OFFSITE_TYPE, eOffsiteType.Offsite))
             typSB.AppendLine(" THEN ")
             typSB.AppendLine("      " & clsParamVar.GetID(typConnection, clsParamVar.CAT_TRCK_LOC, e_TrackingLocation.ProposedDepot))
 
             typSB.Append(" WHEN MTRK.ManifestType = " & e_ManifestType.LastMile & " AND TMS_ConsignmentContainer.DropOffDirectFlag = 1 AND TMS_ConsignmentContainer.ReturnOffsiteTypeID <> ")
-            typSB.Append(clsParamVar.GetID(typConnection, clsParamVar.CAT_OFFSITE_TYPE, e_OffsiteType.Offsite))
+            typSB.Append(clsParamVar.GetID(typConnection, clsParamVar.CAT_OFFSITE_TYPE, eOffsiteType.Offsite))
             typSB.AppendLine(" THEN ")
             typSB.AppendLine("      " & clsParamVar.GetID(typConnection, clsParamVar.CAT_TRCK_LOC, e_TrackingLocation.DropOffCustomer))
 
@@ -328,9 +328,9 @@ Partial Public Class clsTMS_Manifest
             If _freightTypeClass.GetFlagField(6) = 1 Then
                 ' A LastMile line whose ReturnOffsiteTypeID is neither Yard nor Offsite, or is
                 ' NULL from the LEFT JOIN, falls to the ELSE and gets WaitingForDeparture.
-                typSB.AppendLine(" WHEN ManifestLine.ManifestType = " & e_ManifestType.LastMile & " AND TMS_ConsignmentContainer.ReturnOffsiteTypeID = " & clsParamVar.GetID(typConnection, clsParamVar.CAT_OFFSITE_TYPE, e_OffsiteType.Yard) & " THEN ")
+                typSB.AppendLine(" WHEN ManifestLine.ManifestType = " & e_ManifestType.LastMile & " AND TMS_ConsignmentContainer.ReturnOffsiteTypeID = " & clsParamVar.GetID(typConnection, clsParamVar.CAT_OFFSITE_TYPE, eOffsiteType.Yard) & " THEN ")
                 typSB.AppendLine(clsParamVar.GetID(typConnection, clsParamVar.CAT_TRCK_STAT, e_TrackingStatus.WaitingForLoading))
-                typSB.Append(" WHEN ManifestLine.ManifestType = " & e_ManifestType.LastMile & " AND TMS_ConsignmentContainer.ReturnOffsiteTypeID = " & clsParamVar.GetID(typConnection, clsParamVar.CAT_OFFSITE_TYPE, e_OffsiteType.Offsite) & " THEN ")
+                typSB.Append(" WHEN ManifestLine.ManifestType = " & e_ManifestType.LastMile & " AND TMS_ConsignmentContainer.ReturnOffsiteTypeID = " & clsParamVar.GetID(typConnection, clsParamVar.CAT_OFFSITE_TYPE, eOffsiteType.Offsite) & " THEN ")
                 typSB.AppendLine(clsParamVar.GetID(typConnection, clsParamVar.CAT_TRCK_STAT, e_TrackingStatus.WaitingForDispatchOffsite))
             End If
             typSB.AppendLine(" ELSE " & sNewPlanningStatusID & " END ")
@@ -366,8 +366,8 @@ Partial Public Class clsTMS_Manifest
                 typSB.AppendLine(GetSQL_CreatePackageDepotRecords(sManifestLineWhere, typConnection))
                 'Update the PackageStatusID
                 typSB.AppendLine("UPDATE TMS_TransportPackage SET StatusID = CASE WHEN ManifestLine.ManifestType = " & e_ManifestType.InboundBackload & " THEN ")
-                typSB.AppendLine(clsParamVar.GetID(typConnection, clsParamVar.CAT_TRNS_PKG_STATUS, e_TransportPackageStatus.Staged))
-                typSB.AppendLine(" ELSE " & clsParamVar.GetID(typConnection, clsParamVar.CAT_TRNS_PKG_STATUS, e_TransportPackageStatus.AllocatedtoManifest))
+                typSB.AppendLine(clsParamVar.GetID(typConnection, clsParamVar.CAT_TRNS_PKG_STATUS, eTransportPackageStatus.Staged))
+                typSB.AppendLine(" ELSE " & clsParamVar.GetID(typConnection, clsParamVar.CAT_TRNS_PKG_STATUS, eTransportPackageStatus.AllocatedtoManifest))
                 typSB.AppendLine(" END FROM TMS_ManifestLine AS ManifestLine ")
                 typSB.AppendLine(" INNER JOIN TMS_TransportPackage ON TMS_TransportPackage.ID = ManifestLine.TransportPackageID ")
                 typSB.AppendLine(sManifestLineWhere)

@@ -35,19 +35,19 @@ Partial Public Class clsTMS_Manifest
       ' The IDs are kept as strings because they are concatenated straight into the SQL text.
       lOpenToPickupID = clsParamVar.GetID(typConnection, "TRACKING_STATUS",
                                           e_TrackingStatus.eOpenToPickup,
-                                          ReturnTypes.numeric, False)
+                                          ReturnTypes.NumField1, False)
       lOpenToDeliverID = clsParamVar.GetID(typConnection, "TRACKING_STATUS",
                                            e_TrackingStatus.eOpenToDeliver,
-                                           ReturnTypes.numeric, False)
+                                           ReturnTypes.NumField1, False)
       lOpenToPickupLateID = clsParamVar.GetID(typConnection, "TRACKING_STATUS",
                                               e_TrackingStatus.eOpenToPickupLate,
-                                              ReturnTypes.numeric, False)
+                                              ReturnTypes.NumField1, False)
       lUnableToPickupID = clsParamVar.GetID(typConnection, "TRACKING_STATUS",
                                             e_TrackingStatus.eUnableToPickup,
-                                            ReturnTypes.numeric, False)
+                                            ReturnTypes.NumField1, False)
       lDriverWarehouseID = clsParamVar.GetID(typConnection, "TRACKING_STATUS",
                                              e_TrackingStatus.eDriverWarehouse,
-                                             ReturnTypes.numeric, False)
+                                             ReturnTypes.NumField1, False)
 
       ' The list must hold at least one ID, because an empty list produces "IN ()", which T-SQL
       ' rejects. For example, IDs {101, 102} give " MTRK.ID IN (101,102)".
@@ -144,14 +144,14 @@ Partial Public Class clsTMS_Manifest
 
       Dim strCheckStatus As String = ""
 
-      lAtDepotStatus = clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.eAtDepot, ReturnTypes.numeric, False)
-      lOpenToReturnStatus = clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.eOpenToReturn, ReturnTypes.numeric, False)
+      lAtDepotStatus = clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.eAtDepot, ReturnTypes.NumField1, False)
+      lOpenToReturnStatus = clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.eOpenToReturn, ReturnTypes.NumField1, False)
 
       strCheckStatus = " WHERE " & vbNewLine
       strCheckStatus &= " MTRK.ID IN (" & String.Join(",", lstManifestLineID) & ")" & vbNewLine
       strCheckStatus &= " AND " & vbNewLine
-      strCheckStatus &= " MTRK.LineStatusID IN (" & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.eConfirmedReturn, ReturnTypes.numeric, False)
-      strCheckStatus &= ", " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.eConfirmedReturnLate, ReturnTypes.numeric, False) & ")"
+      strCheckStatus &= " MTRK.LineStatusID IN (" & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.eConfirmedReturn, ReturnTypes.NumField1, False)
+      strCheckStatus &= ", " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.eConfirmedReturnLate, ReturnTypes.NumField1, False) & ")"
 
 
       ' -----------------------------------------------------------------------------------------------------------
@@ -289,10 +289,10 @@ Partial Public Class clsTMS_Manifest
           ' These are the statuses a line may move from into Delivered or Picked Up. Unable To
           ' Pickup is included, so a line marked that way can still be completed.
           Dim lstFromStatusID As New List(Of Int64)({typTrackingParams.ActiveStatusID, typTrackingParams.PickedUpStatusID})
-          lstFromStatusID.Add(clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.eContainerActive, ReturnTypes.numeric, False))
-          lstFromStatusID.Add(clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.eContainerActiveLate, ReturnTypes.numeric, False))
-          lstFromStatusID.Add(clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.eContainerPickedUp, ReturnTypes.numeric, False))
-          lstFromStatusID.Add(clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.eUnableToPickup, ReturnTypes.numeric, False))
+          lstFromStatusID.Add(clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.eContainerActive, ReturnTypes.NumField1, False))
+          lstFromStatusID.Add(clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.eContainerActiveLate, ReturnTypes.NumField1, False))
+          lstFromStatusID.Add(clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.eContainerPickedUp, ReturnTypes.NumField1, False))
+          lstFromStatusID.Add(clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.eUnableToPickup, ReturnTypes.NumField1, False))
           strSQL = GetSQL_SetManifestLineTo(lstTrackingID, eTrackingStatus, lstFromStatusID, lFreightTypeID, typConnection, lOverrideDepotID)
         Case e_TrackingStatus.eNotDelivered
           strSQL = GetSQL_SetManifestLineToNotDelivered(lstTrackingID, typConnection)
@@ -559,11 +559,11 @@ Partial Public Class clsTMS_Manifest
   Public Shared Sub PopulateStatus(ByVal typManifest As cls_TMS_Manifest, ByVal typConnection As IConnectionVars)
 
     Try
-      typManifest._StatusCode = clsParamVar.GetValue(typConnection, "MANIFEST_STATUS", ReturnTypes.id, typManifest.StatusID, ReturnTypes.code, False, False)
-      typManifest._StatusDescription = clsParamVar.GetValue(typConnection, "MANIFEST_STATUS", ReturnTypes.id, typManifest.StatusID, ReturnTypes.description, False, False)
+      typManifest._StatusCode = clsParamVar.GetValue(typConnection, "MANIFEST_STATUS", ReturnTypes.ID, typManifest.StatusID, ReturnTypes.Code, False, False)
+      typManifest._StatusDescription = clsParamVar.GetValue(typConnection, "MANIFEST_STATUS", ReturnTypes.ID, typManifest.StatusID, ReturnTypes.Description, False, False)
       ' Val turns non-numeric or empty text into 0, so an unknown status gives a numeric value of
       ' 0 instead of an error.
-      typManifest._StatusNumeric = Val(clsParamVar.GetValue(typConnection, "MANIFEST_STATUS", ReturnTypes.id, typManifest.StatusID, ReturnTypes.numeric, False, False).ToString)
+      typManifest._StatusNumeric = Val(clsParamVar.GetValue(typConnection, "MANIFEST_STATUS", ReturnTypes.ID, typManifest.StatusID, ReturnTypes.NumField1, False, False).ToString)
       ' Both values start equal to the loaded status.
       typManifest._PrevStatusNumeric = typManifest._StatusNumeric
     Catch ex As Exception

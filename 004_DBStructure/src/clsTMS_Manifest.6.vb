@@ -331,7 +331,7 @@ Partial Public Class clsTMS_Manifest
             If bSuccessful Then bSuccessful = UpdateDocumentDeliveryDates(typTMS_Manifest, typConnection, True, bFromServer)
             ' When StatusID equals the ID held under MANIFEST_STATUS, the child manifests are
             ' cancelled in the same transaction.
-            If bSuccessful AndAlso typTMS_Manifest.StatusID = clsParamVar.GetID(typConnection, "MANIFEST_STATUS", -1, LANTAVIA.Enums.ReturnTypes.ALPHA, False) Then
+            If bSuccessful AndAlso typTMS_Manifest.StatusID = clsParamVar.GetID(typConnection, "MANIFEST_STATUS", -1, LANTAVIA.Enums.ReturnTypes.NumField1, False) Then
                 'Cancel all submanifests...
                 bSuccessful = clsTMS_Manifest.CancelSubManifestByParentManifestID(typTMS_Manifest.ID, typConnection, True)
             End If

@@ -243,7 +243,7 @@ Public Class clsTMS_SubcontractorManifestInvoiceImport
 
     End Function
 
-    Public Shared Function GetSQL_Insert_TMS_SubcontractorManifestImport(ByVal typTMS_SubcontractorInvoiceUpload As DBStructure.cls_TMS_SubcontractorManifestImport, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars) As String
+    Public Shared Function GetSQL_Insert_TMS_SubcontractorManifestImport(ByVal typTMS_SubcontractorInvoiceUpload As cls_TMS_SubcontractorManifestImport, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars) As String
         GetSQL_Insert_TMS_SubcontractorManifestImport = ""
 
         Try

@@ -28,7 +28,7 @@ Public Class TaskSchedulerTestConfiguration
     ''' Result is not in any SELECT, INSERT or UPDATE here, so it always stays at its default
     ''' after a read and is never stored.
     ''' </summary>
-    Public Property Result As TaskResult
+    Public Property Result As clsTaskResult
     Public Property ClientName As String
 
 

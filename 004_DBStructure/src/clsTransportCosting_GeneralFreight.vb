@@ -151,10 +151,10 @@ Public Class clsTransportCosting_GeneralFreight
             ' flag. Standard, like any unmatched value, leaves only the QtyRate fixed charge and
             ' the minimum-cost step to produce a delivery cost.
             Select Case lCalculationMethod
-                Case Is = CDbl(clsParamVar.GetValue(_typConnection, "SUBCON_COST_CALC_METHOD", ReturnTypes.Lookup, eSubcontractorCostCalculationMethod.Standard, ReturnTypes.Invalid, False, False))
-                Case Is = CDbl(clsParamVar.GetValue(_typConnection, "SUBCON_COST_CALC_METHOD", ReturnTypes.Lookup, eSubcontractorCostCalculationMethod.FreightChargeDivCommissionRate, ReturnTypes.Invalid, False, False))
+                Case Is = CDbl(clsParamVar.GetValue(_typConnection, "SUBCON_COST_CALC_METHOD", ReturnTypes.NumField1, eSubcontractorCostCalculationMethod.Standard, ReturnTypes.ID, False, False))
+                Case Is = CDbl(clsParamVar.GetValue(_typConnection, "SUBCON_COST_CALC_METHOD", ReturnTypes.NumField1, eSubcontractorCostCalculationMethod.FreightChargeDivCommissionRate, ReturnTypes.ID, False, False))
                     bIsFixedRateCostCalculation = True
-                Case Is = CDbl(clsParamVar.GetValue(_typConnection, "SUBCON_COST_CALC_METHOD", ReturnTypes.Lookup, eSubcontractorCostCalculationMethod.PieceRateChargesPlusFreight, ReturnTypes.Invalid, False, False))
+                Case Is = CDbl(clsParamVar.GetValue(_typConnection, "SUBCON_COST_CALC_METHOD", ReturnTypes.NumField1, eSubcontractorCostCalculationMethod.PieceRateChargesPlusFreight, ReturnTypes.ID, False, False))
                     bIsQuantityRateCostCalculation = True
             End Select
 
@@ -178,9 +178,9 @@ Public Class clsTransportCosting_GeneralFreight
                     End If
                     ' These IDs are set again for each consignment because the same pricing
                     ' variables object is reused across the whole loop.
-                    typPricingVariables_PieceRate.SetPricingTableID(enumPricingTableType.Subcontractor, typCurrConsignemnt.SubcontractorID)
-                    typPricingVariables_PieceRate.SetPricingTableID(enumPricingTableType.SubcontractorZone, typCurrConsignemnt._SubcontractorZoneID)
-                    typPricingVariables_PieceRate.SetPricingTableID(enumPricingTableType.Customer, typCurrConsignemnt.DebtorID)
+                    typPricingVariables_PieceRate.SetPricingTableID(enumPricingTableType.TransportContractor, typCurrConsignemnt.SubcontractorID)
+                    typPricingVariables_PieceRate.SetPricingTableID(enumPricingTableType.SubContractorZone, typCurrConsignemnt._SubcontractorZoneID)
+                    typPricingVariables_PieceRate.SetPricingTableID(enumPricingTableType.Debtor, typCurrConsignemnt.DebtorID)
                     typPricingVariables_PieceRate.SetPricingTableID(enumPricingTableType.TransportMode, typCurrConsignemnt.TransportModeID)
                     typPricingVariables_PieceRate.SetPricingTableID(enumPricingTableType.ConsignmentZone, typCurrConsignemnt._FromDeliveryZoneID)
                     typPricingVariables_PieceRate.SetPricingTableID(enumPricingTableType.PostCodeZoneGroup, typCurrConsignemnt._ToDeliveryZoneID)
@@ -221,9 +221,9 @@ Public Class clsTransportCosting_GeneralFreight
 
                     ' Add on fixed rate costs for whole consigment 
                     If bCalcChargeableCommodityDetail Then
-                        typPricingVariables_General.SetPricingTableID(enumPricingTableType.Subcontractor, typCurrConsignemnt.SubcontractorID)
-                        typPricingVariables_General.SetPricingTableID(enumPricingTableType.SubcontractorZone, typCurrConsignemnt._SubcontractorZoneID)
-                        typPricingVariables_General.SetPricingTableID(enumPricingTableType.Customer, typCurrConsignemnt.DebtorID)
+                        typPricingVariables_General.SetPricingTableID(enumPricingTableType.TransportContractor, typCurrConsignemnt.SubcontractorID)
+                        typPricingVariables_General.SetPricingTableID(enumPricingTableType.SubContractorZone, typCurrConsignemnt._SubcontractorZoneID)
+                        typPricingVariables_General.SetPricingTableID(enumPricingTableType.Debtor, typCurrConsignemnt.DebtorID)
                         typPricingVariables_General.SetPricingTableID(enumPricingTableType.TransportMode, typCurrConsignemnt.TransportModeID)
                         typPricingVariables_General.AssignToPricingSearch(typSearchMinimumRate, eManifestDate)
 
@@ -236,7 +236,7 @@ Public Class clsTransportCosting_GeneralFreight
 
                     If bIsFixedRateCostCalculation Then
                         Dim decSubcontractorCost As Decimal = 0
-                        typPricingVariables_Contractor.SetPricingTableID(enumPricingTableType.ContractorZone, typCurrConsignemnt.ChargeZoneID)
+                        typPricingVariables_Contractor.SetPricingTableID(enumPricingTableType.SubContractorZone, typCurrConsignemnt.ChargeZoneID)
                         typPricingVariables_Contractor.AssignToPricingSearch(typSearchContractorZones, eManifestDate)
                         If typPricingVariables_Contractor.SearchPricingValues(typSearchContractorZones) = TrueFalseErrorType.Found Then
                             CalculateCarrierCost = TrueFalseErrorType.Found
@@ -317,9 +317,9 @@ Public Class clsTransportCosting_GeneralFreight
                         ' DeliveryDate, unlike the other searches, which use DateEntered. Its
                         ' quantity is forced to 1 after AssignToPricingSearch.
                         typSearchMinimumCharge = typPricingVariables_MinimumCost.AssignValuesToPricingCode(typCurrConsignemnt)
-                        typPricingVariables_MinimumCost.SetPricingTableID(enumPricingTableType.Subcontractor, typCurrConsignemnt.SubcontractorID)
-                        typPricingVariables_MinimumCost.SetPricingTableID(enumPricingTableType.SubcontractorZone, typCurrConsignemnt._SubcontractorZoneID)
-                        typPricingVariables_MinimumCost.SetPricingTableID(enumPricingTableType.Customer, typCurrConsignemnt.DebtorID)
+                        typPricingVariables_MinimumCost.SetPricingTableID(enumPricingTableType.TransportContractor, typCurrConsignemnt.SubcontractorID)
+                        typPricingVariables_MinimumCost.SetPricingTableID(enumPricingTableType.SubContractorZone, typCurrConsignemnt._SubcontractorZoneID)
+                        typPricingVariables_MinimumCost.SetPricingTableID(enumPricingTableType.Debtor, typCurrConsignemnt.DebtorID)
                         typPricingVariables_MinimumCost.SetPricingTableID(enumPricingTableType.TransportMode, typCurrConsignemnt.TransportModeID)
                         typPricingVariables_MinimumCost.AssignToPricingSearch(typSearchMinimumCharge, typCurrConsignemnt.DeliveryDate)
                         typSearchMinimumCharge.SearchQuantity = 1
@@ -441,9 +441,9 @@ Public Class clsTransportCosting_GeneralFreight
                         typCurrConsignemnt.ConsignmentLines = clsConsignmentLine.GetConsignmentLines(typCurrConsignemnt.ID, _typConnection, 1,
                                                                                                      False)
                     End If
-                    typPricingVariables_Contractor.SetPricingTableID(enumPricingTableType.Subcontractor, typCurrConsignemnt.SubcontractorID)
-                    typPricingVariables_Contractor.SetPricingTableID(enumPricingTableType.SubcontractorZone, typCurrConsignemnt._SubcontractorZoneID)
-                    typPricingVariables_Contractor.SetPricingTableID(enumPricingTableType.Customer, typCurrConsignemnt.DebtorID)
+                    typPricingVariables_Contractor.SetPricingTableID(enumPricingTableType.TransportContractor, typCurrConsignemnt.SubcontractorID)
+                    typPricingVariables_Contractor.SetPricingTableID(enumPricingTableType.SubContractorZone, typCurrConsignemnt._SubcontractorZoneID)
+                    typPricingVariables_Contractor.SetPricingTableID(enumPricingTableType.Debtor, typCurrConsignemnt.DebtorID)
                     typPricingVariables_Contractor.SetPricingTableID(enumPricingTableType.TransportMode, typCurrConsignemnt.TransportModeID)
 
                     Dim bCalcByUnit As Boolean = False
@@ -481,9 +481,9 @@ Public Class clsTransportCosting_GeneralFreight
                     ' The onforwarding minimum's fixed value is added once to the cost here, not
                     ' used as a floor.
                     If bCalcByUnit Then
-                        typPricingVariables_Minimum.SetPricingTableID(enumPricingTableType.Subcontractor, typCurrConsignemnt.SubcontractorID)
-                        typPricingVariables_Minimum.SetPricingTableID(enumPricingTableType.SubcontractorZone, typCurrConsignemnt._SubcontractorZoneID)
-                        typPricingVariables_Minimum.SetPricingTableID(enumPricingTableType.Customer, typCurrConsignemnt.DebtorID)
+                        typPricingVariables_Minimum.SetPricingTableID(enumPricingTableType.TransportContractor, typCurrConsignemnt.SubcontractorID)
+                        typPricingVariables_Minimum.SetPricingTableID(enumPricingTableType.SubContractorZone, typCurrConsignemnt._SubcontractorZoneID)
+                        typPricingVariables_Minimum.SetPricingTableID(enumPricingTableType.Debtor, typCurrConsignemnt.DebtorID)
                         typPricingVariables_Minimum.SetPricingTableID(enumPricingTableType.TransportMode, typCurrConsignemnt.TransportModeID)
                         typPricingVariables_Minimum.AssignToPricingSearch(typSearchMinimumRate, eManifestDate)
                         If typPricingVariables_Minimum.SearchPricingValues(typSearchMinimumRate) = TrueFalseErrorType.Found Then
@@ -727,15 +727,15 @@ Public Class clsTransportCosting_GeneralFreight
             decContractorOnforwardingCost = 0
             _decContractorDeliveryCost = 0
 
-            typPricingVariables_Contractor.SetPricingTableID(enumPricingTableType.Subcontractor, typSalesOrder.SubcontractorID)
+            typPricingVariables_Contractor.SetPricingTableID(enumPricingTableType.TransportContractor, typSalesOrder.SubcontractorID)
 
             typPricingVariables_Contractor.SetPricingTableID(enumPricingTableType.TransportMode, typSalesOrder.TransportModeID)
 
             Dim typSubcontractorZone As cls_TMS_SubcontractorZone = clsSalesOrder.GetSubcontractorZone(typSalesOrder, _typConnection)
             ' If GetSubcontractorZone returns Nothing, reading ID throws and the method returns
             ' -1.
-            typPricingVariables_Contractor.SetPricingTableID(enumPricingTableType.SubcontractorZone, typSubcontractorZone.ID)
-            typPricingVariables_Contractor.SetPricingTableID(enumPricingTableType.Customer, typSalesOrder.CustomerID)
+            typPricingVariables_Contractor.SetPricingTableID(enumPricingTableType.SubContractorZone, typSubcontractorZone.ID)
+            typPricingVariables_Contractor.SetPricingTableID(enumPricingTableType.Debtor, typSalesOrder.CustomerID)
 
             typSearchSubcontractorCost.SearchQuantity = CDbl(typSalesOrder.GetTotalWeight())
             typPricingVariables_Contractor.AssignToPricingSearch(typSearchSubcontractorCost, eManifestDate)

@@ -319,7 +319,7 @@ Public Class clsTransportCosting_LowestOfMany
             ' is 1-based to match the PricingTableID_n columns: a subcontractor in slot 2 reads
             ' column PricingTableID_3.
             For i As Integer = 0 To 8
-                If pvPricingCodeVariables.CodeTablesList(i).TableTypeEnum = LANTAVIA.Enums.enumPricingTableType.Subcontractor Then
+                If pvPricingCodeVariables.CodeTablesList(i).TableTypeEnum = LANTAVIA.Enums.enumPricingTableType.TransportContractor Then
                     iSubcontractorIndex = i + 1
                     Exit For
                 End If
@@ -429,7 +429,7 @@ Public Class clsTransportCosting_LowestOfMany
             ' The count check guards only an empty list. The loop still reads slots 0 to 8.
             If pvPricingCodeVariables.CodeTablesList.Count > 0 Then
                 For i As Integer = 0 To 8
-                    If pvPricingCodeVariables.CodeTablesList(i).TableTypeEnum = LANTAVIA.Enums.enumPricingTableType.Subcontractor Then
+                    If pvPricingCodeVariables.CodeTablesList(i).TableTypeEnum = LANTAVIA.Enums.enumPricingTableType.TransportContractor Then
                         iSubcontractorIndex = i + 1
                         Exit For
                     End If
@@ -458,8 +458,8 @@ Public Class clsTransportCosting_LowestOfMany
             ' call must come before the specific ones.
             pvPricingCodeVariables.SetPricingTableSearchSetting(LANTAVIA.Enums.EnumSearchSettings.MustExist)
 
-            pvPricingCodeVariables.SetPricingTableSearchSetting(LANTAVIA.Enums.enumPricingTableType.Subcontractor, LANTAVIA.Enums.EnumSearchSettings.CannotExist)
-            pvPricingCodeVariables.SetPricingTableSearchSetting(LANTAVIA.Enums.enumPricingTableType.SubcontractorZone, LANTAVIA.Enums.EnumSearchSettings.CannotExist)
+            pvPricingCodeVariables.SetPricingTableSearchSetting(LANTAVIA.Enums.enumPricingTableType.TransportContractor, LANTAVIA.Enums.EnumSearchSettings.CannotExist)
+            pvPricingCodeVariables.SetPricingTableSearchSetting(LANTAVIA.Enums.enumPricingTableType.SubContractorZone, LANTAVIA.Enums.EnumSearchSettings.CannotExist)
             pvPricingCodeVariables.SetPricingTableSearchSetting(LANTAVIA.Enums.enumPricingTableType.CollectionMethod, LANTAVIA.Enums.EnumSearchSettings.CannotExist)
             strConditions = clsPricingEffectiveDate.GetPricingEffectiveDateConditions(_typConnection, typPricingSearchall, pvPricingCodeVariables.TableSearchSettings)
 

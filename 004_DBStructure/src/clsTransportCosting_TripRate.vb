@@ -45,7 +45,7 @@ Public Class clsTransportCosting_TripRate
             Dim decTotalWeight As Decimal = GetManifestWeight(typManifest.ID)
 
             'Get the cost of the subcontractor delivery cost per manifest.
-            pvPricingCodeVariables.SetPricingTableID(LANTAVIA.Enums.enumPricingTableType.Subcontractor, typManifest.SubcontractorID)
+            pvPricingCodeVariables.SetPricingTableID(LANTAVIA.Enums.enumPricingTableType.TransportContractor, typManifest.SubcontractorID)
             pvPricingCodeVariables.SetPricingTableID(LANTAVIA.Enums.enumPricingTableType.RouteCode, typManifest.RouteCodeID)
             pvPricingCodeVariables.AssignToPricingSearch(typPricingSearch, dtmEffectiveDate)
             ' The total weight replaces the earlier quantity of 1 and picks the weight band.

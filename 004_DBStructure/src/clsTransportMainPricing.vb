@@ -74,7 +74,7 @@ Public Class clsTransportMainPricing
             bReturn = False
             ' When DISABLE_TMS_PRICING equals the Yes ID, pricing is skipped but True is
             ' returned, so callers carry on as if it succeeded.
-            If Val(_typPricingDefaults.GetValue("DISABLE_TMS_PRICING", enumReturnValue.RV_ID)) = Val(clsYesNoVar.GetValue(Me._typConnection, LANTAVIA.Enums.YesNoType.Yes, LANTAVIA.Enums.ReturnTypes.RT_ID)) Then
+            If Val(_typPricingDefaults.GetValue("DISABLE_TMS_PRICING", enumReturnValue.RV_ID)) = Val(clsYesNoVar.GetValue(Me._typConnection, LANTAVIA.Enums.YesNoType.Yes, LANTAVIA.Enums.ReturnTypes.ID)) Then
                 bReturn = True
                 GoTo FunctionExit
             End If
@@ -116,14 +116,14 @@ FunctionExit:
         Try
             bReturn = False
             If typConsignment Is Nothing Then GoTo FunctionExit
-            If Val(_typPricingDefaults.GetValue("DISABLE_TMS_PRICING", enumReturnValue.RV_ID)) = Val(clsYesNoVar.GetValue(Me._typConnection, LANTAVIA.Enums.YesNoType.Yes, LANTAVIA.Enums.ReturnTypes.RT_ID)) Then
+            If Val(_typPricingDefaults.GetValue("DISABLE_TMS_PRICING", enumReturnValue.RV_ID)) = Val(clsYesNoVar.GetValue(Me._typConnection, LANTAVIA.Enums.YesNoType.Yes, LANTAVIA.Enums.ReturnTypes.ID)) Then
                 'BSUPP-99 - Do not automatically re-price consignments on save if the TMS pricing module is disabled at the Client
                 bReturn = True
                 GoTo FunctionExit
             End If
             ' Invoiced, paid and invoiced-off consignments are left untouched and reported as
             ' success, so re-pricing here never changes amounts already billed.
-            eFinStatus = CType(clsParamVar.GetEnum(Me._typConnection, "CONSIGN_FIN_STATUS", typConsignment.FinancialStatusID, ReturnTypes.RT_ENUM, False), eConsignFinStatus)
+            eFinStatus = CType(clsParamVar.GetEnum(Me._typConnection, "CONSIGN_FIN_STATUS", typConsignment.FinancialStatusID, ReturnTypes.NumField1, False), eConsignFinStatus)
             Select Case eFinStatus
                 Case eConsignFinStatus.CONSIGN_FIN_STATUS_INVOICED, eConsignFinStatus.CONSIGN_FIN_STATUS_PAID, eConsignFinStatus.CONSIGN_FIN_STATUS_INVOICED_OFF
                     bReturn = True
@@ -249,7 +249,7 @@ FunctionExit:
                     ' cost weight at zero for the cubic fallback below.
                     lChargeableCommodityID = clsCommodityFunction.GetChargeableCommodity(typLine.CommodityID, Me._typConnection, typCommodity)
                     'Get the default applied weight for each unit of the chargeableCommodity ID
-                    typLine.CostWeight = clsParamVar.GetNumericValue(Me._typConnection, "COMMODITY", ReturnTypes.RT_ID, lChargeableCommodityID, ReturnTypes.RT_NUMFIELD_1, False, False)
+                    typLine.CostWeight = clsParamVar.GetNumericValue(Me._typConnection, "COMMODITY", ReturnTypes.ID, lChargeableCommodityID, ReturnTypes.NumField1, False, False)
                 End If
                 ' End of BSUP-440
 
@@ -408,7 +408,7 @@ FunctionExit:
                 If typLine.CostWeight = 0 And typLine.CommodityID > 0 Then
                     lChargeableCommodityID = clsCommodityFunction.GetChargeableCommodity(typLine.CommodityID, Me._typConnection, commodityVar)
                     'Get the default applied weight for each unit of the chargeableCommodity ID
-                    typLine.CostWeight = clsParamVar.GetNumericValue(Me._typConnection, "COMMODITY", ReturnTypes.RT_ID, lChargeableCommodityID, ReturnTypes.RT_NUMFIELD_1, False, False)
+                    typLine.CostWeight = clsParamVar.GetNumericValue(Me._typConnection, "COMMODITY", ReturnTypes.ID, lChargeableCommodityID, ReturnTypes.NumField1, False, False)
                 End If
                 ' End of BSUP-440
 
@@ -436,6 +436,21 @@ FunctionExit:
         End Try
 
     End Sub
+
+    ''' <summary>
+    ''' The cubic conversion of one line, from the general freight module that prices with the
+    ''' main pricing code.
+    ''' </summary>
+    Public Function GetCubicConversionUnit(ByRef typConsignment As cls_TMS_Consignment, ByVal lLineNumber As Long, ByVal typMainPricingCode As clsNewPricingCodeVariables) As Decimal Implements IConsignmentPricingInterface.GetCubicConversionUnit
+        Try
+            Dim typGeneralFreight As clsTransportPricing_GeneralFreight = TryCast(Me._objPricing, clsTransportPricing_GeneralFreight)
+            If typGeneralFreight Is Nothing Then typGeneralFreight = New clsTransportPricing_GeneralFreight(Me._lMainPricingCodeID, Me._typConnection)
+            Return typGeneralFreight.GetCubicConversionUnit(typConsignment, lLineNumber, typMainPricingCode)
+        Catch ex As Exception
+            _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return 0
+    End Function
 End Class
 
 #End Region

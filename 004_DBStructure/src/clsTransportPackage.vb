@@ -134,7 +134,7 @@ Public Class clsTransportPackage
             Dim strSQL As String = ""
             ' A zero status means none was chosen, so new packages default to the Open status
             ' parameter ID.
-            If typTMS_TransportPackage.StatusID = 0 Then typTMS_TransportPackage.StatusID = clsParamVar.GetID(typConnection, "TRANSPORT_PACKAGE_STATUS", ePackageStatus.Open, ReturnTypes.True_Value, False)
+            If typTMS_TransportPackage.StatusID = 0 Then typTMS_TransportPackage.StatusID = clsParamVar.GetID(typConnection, "TRANSPORT_PACKAGE_STATUS", eTransportPackageStatus.Open, ReturnTypes.NumField1, False)
 
             ' An empty PackageNumber makes the batch declare @PackageNumber from the generated
             ' number expression. GetSQL_Insert_TMS_TransportPackage writes @PackageNumber under
@@ -339,7 +339,7 @@ Public Class clsTransportPackage
 
             ' Here ePackageStatus is the parameter of type eTransportPackageStatus. It hides the
             ' ePackageStatus enum used elsewhere in this class.
-            Dim lStatusID As Long = clsParamVar.GetID(typConnection, "TRANSPORT_PACKAGE_STATUS", ePackageStatus, ReturnTypes.True_Value, False)
+            Dim lStatusID As Long = clsParamVar.GetID(typConnection, "TRANSPORT_PACKAGE_STATUS", ePackageStatus, ReturnTypes.NumField1, False)
 
             Dim strSQL As String = GetSQL_Update_TMS_TransportPackageStatus(lTransportPackageId, lStatusID, typConnection)
 
@@ -380,16 +380,16 @@ Public Class clsTransportPackage
             Select Case eManifestType
                 Case e_ManifestType.FirstLeg
                     If bIsRemove = True Then
-                        lOperationalStatusID = clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", eConsignOperStatus.In_, ReturnTypes.True_Value, False)
+                        lOperationalStatusID = clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", eConsignOperStatus.In_, ReturnTypes.NumField1, False)
                     Else
-                        lOperationalStatusID = clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", eConsignOperStatus.Outgoing, ReturnTypes.True_Value, False)
+                        lOperationalStatusID = clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", eConsignOperStatus.Outgoing, ReturnTypes.NumField1, False)
                     End If
 
                 Case e_ManifestType.Unloading
                     If bIsRemove = True Then
-                        lOperationalStatusID = clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", eConsignOperStatus.IsAtDepot, ReturnTypes.True_Value, False)
+                        lOperationalStatusID = clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", eConsignOperStatus.IsAtDepot, ReturnTypes.NumField1, False)
                     Else
-                        lOperationalStatusID = clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", eConsignOperStatus.Arrived, ReturnTypes.True_Value, False)
+                        lOperationalStatusID = clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", eConsignOperStatus.Arrived, ReturnTypes.NumField1, False)
                     End If
 
                 Case Else
@@ -436,8 +436,8 @@ Public Class clsTransportPackage
             strSql &= " FROM TMS_TransportPackageLine "
             strSql &= " INNER JOIN TMS_TransportPackage ON TMS_TransportPackage.ID = TMS_TransportPackageLine.TransportPackageID "
             strSql &= " WHERE TMS_TransportPackageLine.ConsignmentID = " & lConsignmentID
-            strSql &= " AND TMS_TransportPackage.StatusID NOT IN (" & clsParamVar.GetID(typConnection, "TRANSPORT_PACKAGE_STATUS", ePackageStatus.Empty, ReturnTypes.True_Value, False)
-            strSql &= ", " & clsParamVar.GetID(typConnection, "TRANSPORT_PACKAGE_STATUS", ePackageStatus.Closed, ReturnTypes.True_Value, False)
+            strSql &= " AND TMS_TransportPackage.StatusID NOT IN (" & clsParamVar.GetID(typConnection, "TRANSPORT_PACKAGE_STATUS", eTransportPackageStatus.Empty, ReturnTypes.NumField1, False)
+            strSql &= ", " & clsParamVar.GetID(typConnection, "TRANSPORT_PACKAGE_STATUS", eTransportPackageStatus.Closed, ReturnTypes.NumField1, False)
             strSql &= ")"
 
             Dim dstData As DataSet = typConnection.dbcConnector.GetDataSet(strSql)
@@ -481,9 +481,9 @@ Public Class clsTransportPackage
                 strSql &= " SELECT 0 AS ConsignmentID "
                 strSql &= ", TRK.LocationReferenceTypeID "
                 strSql &= ", TRK.LocationReferenceID "
-                strSql &= ", CASE WHEN TRK.LocationReferenceTypeID = " & clsParamVar.GetID(typConnection, "TRACKING_LOCATION", eConsignmentLocation.StartDepot, ReturnTypes.True_Value, False) & " THEN "
-                strSql &= "  " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", eLineStatus.AtDepot, ReturnTypes.True_Value, False)
-                strSql &= " ELSE " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", eLineStatus.Delivered, ReturnTypes.True_Value, False)
+                strSql &= ", CASE WHEN TRK.LocationReferenceTypeID = " & clsParamVar.GetID(typConnection, "TRACKING_LOCATION", e_TrackingLocation.StartDepot, ReturnTypes.NumField1, False) & " THEN "
+                strSql &= "  " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.eAtDepot, ReturnTypes.NumField1, False)
+                strSql &= " ELSE " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.Delivered, ReturnTypes.NumField1, False)
                 strSql &= " END AS StatusID "
                 strSql &= ", 1 AS InActualFlag, GetDate() AS LastMovementDate"
                 strSql &= ", " & typTransportPackage.ID & " AS TransportPackageID "
@@ -539,7 +539,7 @@ Public Class clsTransportPackage
             strSQL.AppendLine((String.Format(",{0}  AS UserID ", lUserID)))
             strSQL.AppendLine(", 0 AS DepotID")
             strSQL.AppendLine(String.Format(",{0} AS ManifestID ", lManifestID))
-            strSQL.AppendLine(String.Format(", {0}", clsParamVar.GetID(typConnection, "BARCODE_SCAN_ACTION", eAction, ReturnTypes.True_Value, False)))
+            strSQL.AppendLine(String.Format(", {0}", clsParamVar.GetID(typConnection, "BARCODE_SCAN_ACTION", eAction, ReturnTypes.NumField1, False)))
             strSQL.AppendLine(", GetDate() AS DateCreated ")
             strSQL.AppendLine(" FROM TMS_TransportPackageLine ")
             strSQL.AppendLine(" INNER JOIN TMS_Consignment ON TMS_Consignment.ID = TMS_TransportPackageLine.ConsignmentID ")
@@ -835,11 +835,11 @@ Public Class clsTransportPackage
             ' such packages.
             strSQL = "SELECT TOP 1 ManifestID, TMS_Manifest.FromDepotID, TMS_Manifest.ToDepotID FROM TMS_ManifestLine "
             strSQL &= " INNER JOIN TMS_Manifest ON TMS_Manifest.ID = TMS_ManifestLine.ManifestID "
-            strSQL &= String.Format(" WHERE TransportPackageID = {0} AND LineStatusID IN(", lTMS_TransportPackageID) & clsParamVar.GetID(typConnection, "TRACKING_STATUS", eLineStatus.Bagging, ReturnTypes.True_Value, False)
-            strSQL &= ", " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", eLineStatus.Palletised, ReturnTypes.True_Value, False)
-            strSQL &= ", " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", eLineStatus.ForSortation, ReturnTypes.True_Value, False)
-            strSQL &= ", " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", eLineStatus.Loaded, ReturnTypes.True_Value, False)
-            strSQL &= ", " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", eLineStatus.InTransit, ReturnTypes.True_Value, False) & ")"
+            strSQL &= String.Format(" WHERE TransportPackageID = {0} AND LineStatusID IN(", lTMS_TransportPackageID) & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.Bagging, ReturnTypes.NumField1, False)
+            strSQL &= ", " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.Palletised, ReturnTypes.NumField1, False)
+            strSQL &= ", " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.ForSortation, ReturnTypes.NumField1, False)
+            strSQL &= ", " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.Loaded, ReturnTypes.NumField1, False)
+            strSQL &= ", " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.InTransit, ReturnTypes.NumField1, False) & ")"
             dstData = typConnection.dbcConnector.GetDataSet(strSQL)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dstData)
                 Case TrueFalseErrorType.True_
@@ -899,8 +899,8 @@ Public Class clsTransportPackage
             ' Excludes Empty and Closed packages and the lExceptID package. Lines are not loaded
             ' for these packages.
             Dim strWhere As String = String.Format(" WHERE [ID] <> {0} AND ContainerID = {1} And StatusID Not In ({2},{3})", lExceptID, lContainerID _
-                                                   , clsParamVar.GetID(typConnection, "TRANSPORT_PACKAGE_STATUS", ePackageStatus.Empty, ReturnTypes.True_Value, False) _
-                                                   , clsParamVar.GetID(typConnection, "TRANSPORT_PACKAGE_STATUS", ePackageStatus.Closed, ReturnTypes.True_Value, False))
+                                                   , clsParamVar.GetID(typConnection, "TRANSPORT_PACKAGE_STATUS", eTransportPackageStatus.Empty, ReturnTypes.NumField1, False) _
+                                                   , clsParamVar.GetID(typConnection, "TRANSPORT_PACKAGE_STATUS", eTransportPackageStatus.Closed, ReturnTypes.NumField1, False))
 
             Dim strSQL As String = GetSQL_TMS_TransportPackage(typConnection, strWhere)
             Dim dstData As DataSet = typConnection.dbcConnector.GetDataSet(strSQL)
@@ -1003,7 +1003,7 @@ Public Class clsTransportPackage
             Dim typPackage As cls_TMS_TransportPackage = GetTMS_TransportPackage(lTransportPackageID, typConnection, False)
             ' An already closed package returns True without changes, so a repeat call is
             ' harmless.
-            If typPackage.StatusID = clsParamVar.GetID(typConnection, "TRANSPORT_PACKAGE_STATUS", ePackageStatus.Closed, ReturnTypes.True_Value, False) Then Return True
+            If typPackage.StatusID = clsParamVar.GetID(typConnection, "TRANSPORT_PACKAGE_STATUS", eTransportPackageStatus.Closed, ReturnTypes.NumField1, False) Then Return True
 
             ' This check runs before the transaction. A package on an active manifest or under a
             ' manifest lock is refused with a message.
@@ -1074,9 +1074,9 @@ Public Class clsTransportPackage
                 ' Not final: each line's previous planning row is reopened (OutActualFlag 0) and
                 ' its status restored. The status becomes AtDepot for a StartDepot location and
                 ' Delivered otherwise, so the items count as back where they were before packing.
-                strSQL.Append("UPDATE TMS_ConsignmentPlanning SET OutActualFlag = 0, StatusID = CASE WHEN LocationReferenceTypeID = " & clsParamVar.GetID(typConnection, "TRACKING_LOCATION", eConsignmentLocation.StartDepot, ReturnTypes.True_Value, False))
-                strSQL.AppendLine(" THEN " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", eLineStatus.AtDepot, ReturnTypes.True_Value, False))
-                strSQL.AppendLine(" ELSE " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", eLineStatus.Delivered, ReturnTypes.True_Value, False))
+                strSQL.Append("UPDATE TMS_ConsignmentPlanning SET OutActualFlag = 0, StatusID = CASE WHEN LocationReferenceTypeID = " & clsParamVar.GetID(typConnection, "TRACKING_LOCATION", e_TrackingLocation.StartDepot, ReturnTypes.NumField1, False))
+                strSQL.AppendLine(" THEN " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.eAtDepot, ReturnTypes.NumField1, False))
+                strSQL.AppendLine(" ELSE " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.Delivered, ReturnTypes.NumField1, False))
                 strSQL.AppendLine(" END")
                 strSQL.AppendLine(" FROM TMS_ConsignmentPlanning")
                 strSQL.AppendLine(" INNER JOIN TMS_TransportPackageLine ON TMS_TransportPackageLine.PrevPlanningID = TMS_ConsignmentPlanning.ID")
@@ -1093,13 +1093,13 @@ Public Class clsTransportPackage
                 ' Final: one Delivered row is added per package line, at the current depot as
                 ' EndDepot. TransportPackageID is not set on these rows, so queries on
                 ' package-level rows do not pick them up.
-                strSQL.AppendLine(String.Format("SELECT TMS_TransportPackageLine.ConsignmentID, TMS_TransportPackageLine.CNItemLineID, {0}", clsParamVar.GetID(typConnection, "TRACKING_LOCATION", eConsignmentLocation.EndDepot, ReturnTypes.True_Value, False)))
+                strSQL.AppendLine(String.Format("SELECT TMS_TransportPackageLine.ConsignmentID, TMS_TransportPackageLine.CNItemLineID, {0}", clsParamVar.GetID(typConnection, "TRACKING_LOCATION", e_TrackingLocation.EndDepot, ReturnTypes.NumField1, False)))
                 strSQL.AppendLine(String.Format(", {0}, 1 AS InActualFlag", lCurrentDepotID))
-                strSQL.AppendLine(String.Format(", {0}, GetDate() AS LastMovementDate", clsParamVar.GetID(typConnection, "TRACKING_STATUS", eLineStatus.Delivered, ReturnTypes.True_Value, False)))
+                strSQL.AppendLine(String.Format(", {0}, GetDate() AS LastMovementDate", clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.Delivered, ReturnTypes.NumField1, False)))
                 strSQL.AppendLine("FROM TMS_TransportPackageLine ")
                 strSQL.AppendLine(String.Format(" WHERE TransportPackageID = {0}", lTransportPackageID))
                 'Update the current location record to have a status of 'Completed'
-                strSQL.Append(String.Format("UPDATE TMS_ConsignmentPlanning SET OutActualFlag = 1, StatusID = {0}", clsParamVar.GetID(typConnection, "TRACKING_STATUS", eLineStatus.Completed, ReturnTypes.True_Value, False)))
+                strSQL.Append(String.Format("UPDATE TMS_ConsignmentPlanning SET OutActualFlag = 1, StatusID = {0}", clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.Completed, ReturnTypes.NumField1, False)))
                 ' Every package-level row is then closed as Completed.
                 strSQL.AppendLine(String.Format(" WHERE TransportPackageID = {0} AND ConsignmentID = 0", lTransportPackageID))
             End If
@@ -1118,7 +1118,7 @@ Public Class clsTransportPackage
                 ' Closing the package here is what makes a repeat call return early at the status
                 ' check.
                 strSQL.Clear()
-                strSQL.AppendLine("UPDATE TMS_TransportPackage SET StatusID = " & clsParamVar.GetID(typConnection, "TRANSPORT_PACKAGE_STATUS", ePackageStatus.Closed, ReturnTypes.True_Value, False))
+                strSQL.AppendLine("UPDATE TMS_TransportPackage SET StatusID = " & clsParamVar.GetID(typConnection, "TRANSPORT_PACKAGE_STATUS", eTransportPackageStatus.Closed, ReturnTypes.NumField1, False))
                 strSQL.AppendLine(", LastUpdated = GetDate(), LastUserID = " & typConnection.chlHandler.UserID & " WHERE ID = " & typPackage.ID)
                 blnProceed = typConnection.dbcConnector.ExecTransaction(strSQL.ToString)
             End If
@@ -1154,11 +1154,11 @@ Public Class clsTransportPackage
                 strSQL.AppendLine("DELETE TMS_ManifestLine FROM TMS_ManifestLine ")
                 strSQL.AppendLine("INNER JOIN TMS_Manifest ON TMS_Manifest.ID = TMS_ManifestLine.ManifestID")
                 strSQL.AppendLine("WHERE TMS_ManifestLine.TransportPackageID = " & typPackage.ID)
-                strSQL.Append("AND TMS_ManifestLine.LineStatusID NOT IN (" & clsParamVar.GetID(typConnection, "TRACKING_STATUS", eLineStatus.Completed, ReturnTypes.True_Value, False))
-                strSQL.Append("," & clsParamVar.GetID(typConnection, "TRACKING_STATUS", eLineStatus.PartDelivered, ReturnTypes.True_Value, False))
-                strSQL.Append("," & clsParamVar.GetID(typConnection, "TRACKING_STATUS", eLineStatus.Received, ReturnTypes.True_Value, False))
-                strSQL.Append("," & clsParamVar.GetID(typConnection, "TRACKING_STATUS", eLineStatus.ReturnedToRecipient, ReturnTypes.True_Value, False))
-                strSQL.Append("," & clsParamVar.GetID(typConnection, "TRACKING_STATUS", eLineStatus.ReadyToPick, ReturnTypes.True_Value, False))
+                strSQL.Append("AND TMS_ManifestLine.LineStatusID NOT IN (" & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.Completed, ReturnTypes.NumField1, False))
+                strSQL.Append("," & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.PartDelivered, ReturnTypes.NumField1, False))
+                strSQL.Append("," & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.Received, ReturnTypes.NumField1, False))
+                strSQL.Append("," & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.ReturnedToRecipient, ReturnTypes.NumField1, False))
+                strSQL.Append("," & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.ReadyToPick, ReturnTypes.NumField1, False))
                 strSQL.AppendLine(")")
                 blnProceed = typConnection.dbcConnector.ExecTransaction(strSQL.ToString)
                 'Unlock the record
@@ -1253,7 +1253,7 @@ Public Class clsTransportPackage
 
             ' Any result other than False_ from CheckLock, whether a lock or a failed check,
             ' refuses the deconstruct.
-            If clsRecordLock.CheckLock(clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", eRecordLockType.Manifest, ReturnTypes.True_Value, False), typPackage.ID, False, typConnection, strRecordID, "", 0) <> TrueFalseErrorType.False_ Then
+            If clsRecordLock.CheckLock(clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", eRecordLockType.Manifest, ReturnTypes.NumField1, False), typPackage.ID, False, typConnection, strRecordID, "", 0) <> TrueFalseErrorType.False_ Then
                 typConnection.chlHandler.MLMsg_Handler("stdRecordLocked", MsgBoxStyle.Exclamation)
                 Return False
             End If
@@ -1342,8 +1342,8 @@ Public Class clsTransportPackage
             ' from depot.
             If typCurrentPackage._CurrentDepotID = 0 Then typCurrentPackage._CurrentDepotID = typCurrentPackage.FromDepotID
 
-            Select Case clsParamVar.GetEnum(typConnection, "TRANSPORT_PACKAGE_STATUS", typCurrentPackage.StatusID, ReturnTypes.True_Value, False)
-                Case ePackageStatus.Closed, ePackageStatus.Collected, ePackageStatus.Empty
+            Select Case clsParamVar.GetEnum(typConnection, "TRANSPORT_PACKAGE_STATUS", typCurrentPackage.StatusID, ReturnTypes.NumField1, False)
+                Case eTransportPackageStatus.Closed, eTransportPackageStatus.Collected, eTransportPackageStatus.Empty
                     'Update queue record to be processed once at least one scan has been carried out to indicate that the request was processed
                     Dim strOldStatus, strUser As String
                     strOldStatus = ""
@@ -1409,7 +1409,7 @@ Public Class clsTransportPackage
 
                         ' A Sort_Bin scan takes the item off this package instead of putting it
                         ' on.
-                        bIs_ScanBin = (typScanLog.ScanActionID = clsParamVar.GetID(typConnection, "BARCODE_SCAN_ACTION", eBarcodeScanAction.Sort_Bin, ReturnTypes.True_Value, False))
+                        bIs_ScanBin = (typScanLog.ScanActionID = clsParamVar.GetID(typConnection, "BARCODE_SCAN_ACTION", eBarcodeScanAction.Sort_Bin, ReturnTypes.NumField1, False))
                         doCancel = False
 
                         'Search Package Lines for this Scan Log
@@ -1502,8 +1502,8 @@ Public Class clsTransportPackage
                                             lstConsignment.Add(.item("TransportPackageLineID"))
                                             'if the Package is for Dispatch - Still At depot / Pending Collected / Collected before being loaded must reject the scanOn
                                             'find transport package and found the condition was set to LoadDefaultIfSet 
-                                            Select Case clsParamVar.GetEnum(typConnection, "TRANSPORT_PACKAGE_STATUS", .item("StatusID"), ReturnTypes.True_Value, False)
-                                                Case ePackageStatus.Open, ePackageStatus.ReadyForCollection, ePackageStatus.Collected
+                                            Select Case clsParamVar.GetEnum(typConnection, "TRANSPORT_PACKAGE_STATUS", .item("StatusID"), ReturnTypes.NumField1, False)
+                                                Case eTransportPackageStatus.Open, eTransportPackageStatus.ReadyForCollection, eTransportPackageStatus.Collected
                                                     bAlreadyAtDepot = True
                                             End Select
 
@@ -1614,7 +1614,7 @@ Public Class clsTransportPackage
                                     ' An item still in a sort bin is confirmed out of it, with the
                                     ' consignment status update, and its planning row is read
                                     ' again.
-                                    If Not tracking Is Nothing AndAlso tracking("LocationReferenceTypeID") = clsParamVar.GetID(typConnection, "TRACKING_LOCATION", eConsignmentLocation.SortBin, ReturnTypes.True_Value, False) Then
+                                    If Not tracking Is Nothing AndAlso tracking("LocationReferenceTypeID") = clsParamVar.GetID(typConnection, "TRACKING_LOCATION", e_TrackingLocation.SortBin, ReturnTypes.NumField1, False) Then
                                         'Deemed to have been removed from pallet
                                         AutoConfirmConsignItems(tracking, typConnection, False)
                                         tracking = clsTMS_Manifest.GetCurrentPlanningRecordDataRow(typScanLog.Barcode, typCurrentPackage._CurrentDepotID, typConnection, True, True)
@@ -1622,7 +1622,7 @@ Public Class clsTransportPackage
                                     ' At the start depot the same confirmation, without the status
                                     ' update, happens only when the
                                     ' ASSUME_SCAN_ONTO_PACKAGE_AT_DEPOT preference is Yes.
-                                    If tracking IsNot Nothing AndAlso tracking("LocationReferenceTypeID") = clsParamVar.GetID(typConnection, "TRACKING_LOCATION", eConsignmentLocation.StartDepot, ReturnTypes.True_Value, False) Then
+                                    If tracking IsNot Nothing AndAlso tracking("LocationReferenceTypeID") = clsParamVar.GetID(typConnection, "TRACKING_LOCATION", e_TrackingLocation.StartDepot, ReturnTypes.NumField1, False) Then
                                         If clsClientPreferences.GetClientPrefDefaultID("ASSUME_SCAN_ONTO_PACKAGE_AT_DEPOT", typConnection) = clsYesNoVar.Yes(typConnection) Then
                                             AutoConfirmConsignItems(tracking, typConnection, True)
                                             tracking = clsTMS_Manifest.GetCurrentPlanningRecordDataRow(typScanLog.Barcode, typCurrentPackage._CurrentDepotID, typConnection, True, True)
@@ -1766,12 +1766,12 @@ Public Class clsTransportPackage
 
             ' This completes every planning row for this consignment and item line, not just the
             ' current one. For CNItemLineID 0 that means every whole-consignment row.
-            strSQL.AppendLine(String.Format("UPDATE TMS_ConsignmentPlanning SET OutActualFlag = 1, StatusID = {0} WHERE ConsignmentID = {1} AND CNItemLineID = {2}", clsParamVar.GetID(typConnection, "TRACKING_STATUS", eLineStatus.Completed, ReturnTypes.True_Value, False), lConsignID, lCNItemID))
+            strSQL.AppendLine(String.Format("UPDATE TMS_ConsignmentPlanning SET OutActualFlag = 1, StatusID = {0} WHERE ConsignmentID = {1} AND CNItemLineID = {2}", clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.Completed, ReturnTypes.NumField1, False), lConsignID, lCNItemID))
             ' The new row is an EndDepot Delivered row at the pickup depot, with
             ' TransportPackageID 0 and no LastMovementDate.
             strSQL.AppendLine("     INSERT INTO TMS_ConsignmentPlanning(ConsignmentID, CNItemLineID, LocationReferenceTypeID, LocationReferenceID, InActualFlag, StatusID, TransportPackageID)")
-            strSQL.AppendLine(String.Format("    VALUES({0}, {1}, {2}", lConsignID, lCNItemID, clsParamVar.GetID(typConnection, "TRACKING_LOCATION", eConsignmentLocation.EndDepot, ReturnTypes.True_Value, False)))
-            strSQL.AppendLine(String.Format("     , {0}, 1, {1}, 0) ", lPickupDepotID, clsParamVar.GetID(typConnection, "TRACKING_STATUS", eLineStatus.Delivered, ReturnTypes.True_Value, False)))
+            strSQL.AppendLine(String.Format("    VALUES({0}, {1}, {2}", lConsignID, lCNItemID, clsParamVar.GetID(typConnection, "TRACKING_LOCATION", e_TrackingLocation.EndDepot, ReturnTypes.NumField1, False)))
+            strSQL.AppendLine(String.Format("     , {0}, 1, {1}, 0) ", lPickupDepotID, clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.Delivered, ReturnTypes.NumField1, False)))
 
             'Only update the consignment status if there is a record for the consignment in a location other than sort bin
             If bDoNotUpdateStatus = False Then
@@ -1779,10 +1779,10 @@ Public Class clsTransportPackage
                 ' row for the consignment, across all its items, is still open (OutActualFlag 0)
                 ' in a SortBin or StartDepot location.
                 strSQL.Append(String.Format("IF NOT EXISTS(SELECT ID FROM TMS_ConsignmentPlanning WHERE ConsignmentID = {0} AND LocationReferenceTypeID IN ({1} ", lConsignID _
-                                            , clsParamVar.GetID(typConnection, "TRACKING_LOCATION", eConsignmentLocation.SortBin, ReturnTypes.True_Value, False)))
-                strSQL.AppendLine(String.Format(", {0}) AND OutActualFlag = 0) ", clsParamVar.GetID(typConnection, "TRACKING_LOCATION", eConsignmentLocation.StartDepot, ReturnTypes.True_Value, False)))
+                                            , clsParamVar.GetID(typConnection, "TRACKING_LOCATION", e_TrackingLocation.SortBin, ReturnTypes.NumField1, False)))
+                strSQL.AppendLine(String.Format(", {0}) AND OutActualFlag = 0) ", clsParamVar.GetID(typConnection, "TRACKING_LOCATION", e_TrackingLocation.StartDepot, ReturnTypes.NumField1, False)))
                 strSQL.AppendLine("BEGIN ")
-                strSQL.AppendLine(String.Format("     UPDATE TMS_Consignment SET PhysicalStatusID = {0} WHERE ID = {1}", clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", eConsignOperStatus.IsAtDepot, ReturnTypes.True_Value, False), lConsignID))
+                strSQL.AppendLine(String.Format("     UPDATE TMS_Consignment SET PhysicalStatusID = {0} WHERE ID = {1}", clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", eConsignOperStatus.IsAtDepot, ReturnTypes.NumField1, False), lConsignID))
                 strSQL.AppendLine("END ")
             End If
 
@@ -1840,8 +1840,8 @@ Public Class clsTransportPackage
                         strSql &= " PackageLine.CNItemLineID = 0 AND TMS_Consignment.Consignment_Reference = " & typConnection.dbcConnector.Str2SQL(sBarcode) & vbNewLine
                 End Select
 
-                strSql &= " AND TMS_TransportPackage.StatusID NOT IN (" & clsParamVar.GetID(typConnection, "TRANSPORT_PACKAGE_STATUS", ePackageStatus.Empty, ReturnTypes.True_Value, False)
-                strSql &= ", " & clsParamVar.GetID(typConnection, "TRANSPORT_PACKAGE_STATUS", ePackageStatus.Closed, ReturnTypes.True_Value, False)
+                strSql &= " AND TMS_TransportPackage.StatusID NOT IN (" & clsParamVar.GetID(typConnection, "TRANSPORT_PACKAGE_STATUS", eTransportPackageStatus.Empty, ReturnTypes.NumField1, False)
+                strSql &= ", " & clsParamVar.GetID(typConnection, "TRANSPORT_PACKAGE_STATUS", eTransportPackageStatus.Closed, ReturnTypes.NumField1, False)
                 strSql &= " )" & vbNewLine
 
                 ' Only consignments dated within the last year are searched.

@@ -56,7 +56,7 @@ Partial Public Class clsTransportPricingCommon
                 For Each typLine As cls_TMS_ConsignmentLine In typConsignment.ConsignmentLines
                     bIncludesPallet = typLine._CommodityCode.ToUpper = "PALLET".ToUpper
                     If Not bIncludesPallet Then
-                        If Val(typCommodityVar.GetCommodity(typLine.CommodityID, ReturnTypes.ChargeableByDefault)) = 1 Then
+                        If Val(typCommodityVar.GetCommodity(typLine.CommodityID, ReturnTypes.FlagField1)) = 1 Then
                             ' this could be possible where the Pallet is priced by using the excess weight code (HDV)
                             bIncludesPallet = True
                         End If
@@ -76,7 +76,7 @@ Partial Public Class clsTransportPricingCommon
                     Dim typLine As cls_TMS_ConsignmentLine = typTempConsignment.ConsignmentLines(i)
                     bIncludesPallet = typLine._CommodityCode.ToUpper = "PALLET".ToUpper
                     If Not bIncludesPallet Then
-                        If Val(typCommodityVar.GetCommodity(typLine.CommodityID, ReturnTypes.ChargeableByDefault)) = 1 Then
+                        If Val(typCommodityVar.GetCommodity(typLine.CommodityID, ReturnTypes.FlagField1)) = 1 Then
                             ' this could be possible where the Pallet is priced by using the excess weight code (HDV)
                             bIncludesPallet = True
                         End If
@@ -184,7 +184,7 @@ Partial Public Class clsTransportPricingCommon
                     If lstAssocPrcCodes(pcIndex).LastPricingSearch Is Nothing Then
                         typPriceSearch = New cls_PricingSearch
                         typPriceSearch = lstAssocPrcCodes(pcIndex).AssignExtraChargeValuesToPricingCode(typConsignment, i)
-                        lstAssocPrcCodes(pcIndex).AssignToPricingSearch(typPriceSearch, enumPricingTableType.ExtraCharges)
+                        lstAssocPrcCodes(pcIndex).AssignToPricingSearch(typPriceSearch, enumPricingTableType.ExtraCharge)
                         typPriceSearch.SearchQuantity = typTempConsignment.ExtraChargeLines(i).Quantity
                         ' Only a FalseValue result marks the line as not priced. Any other
                         ' result leaves _PricedOK unchanged.
@@ -846,7 +846,7 @@ Partial Public Class clsTransportPricingCommon
                         Dim typPercentCode As clsNewPricingCodeVariables = lstAssocPrcCodes.Where(Function(x) x.eInternalPricingEnum = enumInternalPricingCode.HomeDeliveryPercentage).FirstOrDefault()
                         Dim typAutoValueCode As clsNewPricingCodeVariables = Nothing
                         typPriceSearch = typPercentCode.AssignValuesToPricingCode(typConsignment, 0)
-                        typPercentCode.AssignToPricingSearch(typPriceSearch, enumPricingTableType.ExtraCharges)
+                        typPercentCode.AssignToPricingSearch(typPriceSearch, enumPricingTableType.ExtraCharge)
                         eHomeDeliveryPercentResult = typPercentCode.SearchPricingValues(typPriceSearch, True, False, False)
                         ' The percentage comes from the fixed value of the percentage search.
                         Dim dPercentage As Double = typPriceSearch.FixedValue
@@ -859,7 +859,7 @@ Partial Public Class clsTransportPricingCommon
                         For Each typLine As cls_TMS_ConsignmentLine In typConsignment.ConsignmentLines
                             typAutoValueCode = lstAssocPrcCodes.Where(Function(x) x.eInternalPricingEnum = enumInternalPricingCode.HomeDelivery).FirstOrDefault()
                             typPriceSearch = typAutoValueCode.AssignValuesToPricingCode(typConsignment, Array.IndexOf(typConsignment.ConsignmentLines, typLine))
-                            typAutoValueCode.AssignToPricingSearch(typPriceSearch, enumPricingTableType.ExtraCharges)
+                            typAutoValueCode.AssignToPricingSearch(typPriceSearch, enumPricingTableType.ExtraCharge)
                             eHomeDeliveryValueResult = typAutoValueCode.SearchPricingValues(typPriceSearch, True, False, False)
                             ' Lines are keyed by their numeric line number, so line numbers
                             ' must be distinct. Val turns a non-numeric number into 0.

@@ -54,10 +54,10 @@ Partial Public Class clsTransportPricingCommon
             If typDebtor.ConsignmentPricingMethod <= 0 Then
                 eOverallMethod = 0
             Else
-                eOverallMethod = clsParamVar.GetEnum(typConnection, "CON_OVERALL_PRICING_METHOD", typDebtor.ConsignmentPricingMethod, ReturnTypes.ENUM, False)
+                eOverallMethod = clsParamVar.GetEnum(typConnection, "CON_OVERALL_PRICING_METHOD", typDebtor.ConsignmentPricingMethod, ReturnTypes.NumField1, False)
             End If
             If eOverallMethod = 0 Then
-                eOverallMethod = clsParamVar.GetEnum(typConnection, "CON_OVERALL_PRICING_METHOD", clsClientPreferences.GetClientPrefDefaultID("DEFAULT_PRICING_METHOD", typConnection), ReturnTypes.ENUM, False)
+                eOverallMethod = clsParamVar.GetEnum(typConnection, "CON_OVERALL_PRICING_METHOD", clsClientPreferences.GetClientPrefDefaultID("DEFAULT_PRICING_METHOD", typConnection), ReturnTypes.NumField1, False)
                 ' NotFound is mapped to 0 so that the fixed default below still applies.
                 If eOverallMethod = enumConOverallPricingMethod.NotFound Then
                     eOverallMethod = 0
@@ -66,13 +66,13 @@ Partial Public Class clsTransportPricingCommon
             If eOverallMethod = 0 Then
                 eOverallMethod = enumConOverallPricingMethod.BREAK_DOWN_EACH_LINE
             End If
-            sDecribeOverallPricingMethod = clsParamVar.GetValue(typConnection, "CON_OVERALL_PRICING_METHOD", ReturnTypes.ENUM, eOverallMethod, ReturnTypes.NAME, False, False)
+            sDecribeOverallPricingMethod = clsParamVar.GetValue(typConnection, "CON_OVERALL_PRICING_METHOD", ReturnTypes.NumField1, eOverallMethod, ReturnTypes.Description, False, False)
 
             ' A missing or non-positive debtor setting falls back to ENTER_WEIGHT_BASIC_CHARGE.
             If typDebtor.WeightBasicChargeMethod <= 0 Then
                 eBasicChargeMethod = 0
             Else
-                eBasicChargeMethod = CInt(Val(clsParamVar.GetEnum(typConnection, "WEIGHT_BASIC_CHARGE_METHOD", typDebtor.WeightBasicChargeMethod, ReturnTypes.ENUM, False)))
+                eBasicChargeMethod = CInt(Val(clsParamVar.GetEnum(typConnection, "WEIGHT_BASIC_CHARGE_METHOD", typDebtor.WeightBasicChargeMethod, ReturnTypes.NumField1, False)))
             End If
             If eBasicChargeMethod = 0 Then
                 eBasicChargeMethod = enumWeightBasicChargeMethod.ENTER_WEIGHT_BASIC_CHARGE
@@ -139,7 +139,7 @@ Partial Public Class clsTransportPricingCommon
                     End If
                     ' The dangerous-goods check compares the freight type's parameter value, not
                     ' its ID.
-                    If CInt(Val(clsParamVar.GetValue(typConnection, "FREIGHT_TYPE", ReturnTypes.ID, .FreightTypeID, ReturnTypes.VALUE, False, False))) = PricingParameters.FREIGHT_TYPE.Dangerous_Goods Then
+                    If CInt(Val(clsParamVar.GetValue(typConnection, "FREIGHT_TYPE", ReturnTypes.ID, .FreightTypeID, ReturnTypes.NumField1, False, False))) = PricingParameters.FREIGHT_TYPE.Dangerous_Goods Then
                         .CommodityDetailDesc.AppendLine(String.Format("Dangerous Goods"))
                     End If
                 End If
@@ -175,10 +175,10 @@ Partial Public Class clsTransportPricingCommon
                     If typPrcCode.SenderDelZoneCode = "" Then
                         Dim ChrgZone As LANTAVIA.Entities.cls_ChargeZone = clsTransportPricing_ChargeZone_Cache.GetChargeZone(typConsignment.ChargeZoneID, typConnection)
                         If ChrgZone.ID > 0 Then
-                            typPrcCode.SenderDelZoneCode = clsParamVar.GetValue(typConnection, "DELIV_ZONE", ReturnTypes.ID, ChrgZone.FromDeliveryZoneID, ReturnTypes.REF, False, False)
-                            typPrcCode.SenderDelZoneDesc = clsParamVar.GetValue(typConnection, "DELIV_ZONE", ReturnTypes.ID, ChrgZone.FromDeliveryZoneID, ReturnTypes.NAME, False, False)
-                            typPrcCode.ReceiverDelZoneCode = clsParamVar.GetValue(typConnection, "DELIV_ZONE", ReturnTypes.ID, ChrgZone.ToDeliveryZoneID, ReturnTypes.REF, False, False)
-                            typPrcCode.ReceiverDelZoneDesc = clsParamVar.GetValue(typConnection, "DELIV_ZONE", ReturnTypes.ID, ChrgZone.ToDeliveryZoneID, ReturnTypes.NAME, False, False)
+                            typPrcCode.SenderDelZoneCode = clsParamVar.GetValue(typConnection, "DELIV_ZONE", ReturnTypes.ID, ChrgZone.FromDeliveryZoneID, ReturnTypes.Code, False, False)
+                            typPrcCode.SenderDelZoneDesc = clsParamVar.GetValue(typConnection, "DELIV_ZONE", ReturnTypes.ID, ChrgZone.FromDeliveryZoneID, ReturnTypes.Description, False, False)
+                            typPrcCode.ReceiverDelZoneCode = clsParamVar.GetValue(typConnection, "DELIV_ZONE", ReturnTypes.ID, ChrgZone.ToDeliveryZoneID, ReturnTypes.Code, False, False)
+                            typPrcCode.ReceiverDelZoneDesc = clsParamVar.GetValue(typConnection, "DELIV_ZONE", ReturnTypes.ID, ChrgZone.ToDeliveryZoneID, ReturnTypes.Description, False, False)
                         End If
                     End If
                 End If
@@ -206,9 +206,9 @@ Partial Public Class clsTransportPricingCommon
 
             ' The flags are not reset here, so a charge-zone match from the section above still
             ' counts as matched.
-            If typPrcCode.Contains(enumPricingTableType.ZONES_FROM) = True And typPrcCode.Contains(enumPricingTableType.ZONES_TO) = True Then
+            If typPrcCode.Contains(enumPricingTableType.FromZone) = True And typPrcCode.Contains(enumPricingTableType.ToZone) = True Then
                 If typPrcCode.LastPricingSearch IsNot Nothing Then
-                    If typPrcCode.GetMatchedTableID(enumPricingTableType.ZONES_FROM, typPrcCode.LastPricingSearch, lMatchID) = True Then
+                    If typPrcCode.GetMatchedTableID(enumPricingTableType.FromZone, typPrcCode.LastPricingSearch, lMatchID) = True Then
                         ' A match on either end of the consignment sets the flag, so prices stored
                         ' for the reverse direction still read as matched.
                         If lMatchID = typConsignment._FromDeliveryZoneID Then
@@ -218,7 +218,7 @@ Partial Public Class clsTransportPricingCommon
                             bFromMatched = True
                         End If
                     End If
-                    If typPrcCode.GetMatchedTableID(enumPricingTableType.ZONES_TO, typPrcCode.LastPricingSearch, lMatchID) = True Then
+                    If typPrcCode.GetMatchedTableID(enumPricingTableType.ToZone, typPrcCode.LastPricingSearch, lMatchID) = True Then
                         If lMatchID = typConsignment._ToDeliveryZoneID Then
                             bToMatched = True
                         End If
@@ -244,12 +244,12 @@ Partial Public Class clsTransportPricingCommon
                 End If
             End If
 
-            If typPrcCode.Contains(enumPricingTableType.AREA_FROM) = True And typPrcCode.Contains(enumPricingTableType.AREA_TO) = True Then
+            If typPrcCode.Contains(enumPricingTableType.SenderArea) = True And typPrcCode.Contains(enumPricingTableType.ReceiverArea) = True Then
                 ' Area matching starts fresh, so a zone match cannot mark the areas as matched.
                 bFromMatched = False
                 bToMatched = False
                 If typPrcCode.LastPricingSearch IsNot Nothing Then
-                    If typPrcCode.GetMatchedTableID(enumPricingTableType.AREA_FROM, typPrcCode.LastPricingSearch, lMatchID) = True Then
+                    If typPrcCode.GetMatchedTableID(enumPricingTableType.SenderArea, typPrcCode.LastPricingSearch, lMatchID) = True Then
                         If lMatchID = typConsignment.SenderAreaID Then
                             bFromMatched = True
                         End If
@@ -257,7 +257,7 @@ Partial Public Class clsTransportPricingCommon
                             bFromMatched = True
                         End If
                     End If
-                    If typPrcCode.GetMatchedTableID(enumPricingTableType.AREA_TO, typPrcCode.LastPricingSearch, lMatchID) = True Then
+                    If typPrcCode.GetMatchedTableID(enumPricingTableType.ReceiverArea, typPrcCode.LastPricingSearch, lMatchID) = True Then
                         If lMatchID = typConsignment.ReceiverAreaID Then
                             bToMatched = True
                         End If

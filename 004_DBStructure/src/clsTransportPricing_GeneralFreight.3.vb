@@ -546,7 +546,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                             ' * Only Search Using The Product Code
                             typPricingParameterCode.SetPricingTableID(enumPricingTableType.Commodity_Cube_Conversions, lProductCode)
                             ' ASSIGN SEARCH
-                            typPricingParameterCode.AssignToPricingSearch(typPricingSearch, enumPricingTableType.Principle)
+                            typPricingParameterCode.AssignToPricingSearch(typPricingSearch, enumPricingTableType.Principal)
                             ' SEARCH
                             bPricingOK = typPricingParameterCode.SearchPricingValues(typPricingSearch, True, True, False) = TrueFalseErrorType.True
                             ' Only the first AIR_PLT_STD or AIR_OST_STD code is used, and both
@@ -559,7 +559,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                             typPricingSearch = typPricingParameterCode.AssignValuesToPricingCode(typConsignment, lLineNumber)
 
                             typPricingParameterCode.SetPricingTableID(enumPricingTableType.Commodity_Cube_Conversions, lProductCode)
-                            typPricingParameterCode.AssignToPricingSearch(typPricingSearch, enumPricingTableType.Principle)
+                            typPricingParameterCode.AssignToPricingSearch(typPricingSearch, enumPricingTableType.Principal)
                             bPricingOK = typPricingParameterCode.SearchPricingValues(typPricingSearch, True, True, False) = TrueFalseErrorType.True
                             Exit For
 

@@ -57,7 +57,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                     ' This must run before the chargeable commodity lookup.
                     Dim lngAltUOMCommodityID As Long = clsProdAltUOM.GetProdAltUOM(clsChargeCommodity.ProdAltUOMID, _typConnection).CommodityID
                     If lngAltUOMCommodityID > 0 Then
-                        If clsChargeCommodity.CommodityID <> clsParamVar.GetNumericValue(_typConnection, "COMMODITY", LANTAVIA.Enums.ReturnTypes.MHParametersPARID, CStr(lngAltUOMCommodityID), LANTAVIA.Enums.ReturnTypes.MHParametersNumericValue, False, False) Then
+                        If clsChargeCommodity.CommodityID <> clsParamVar.GetNumericValue(_typConnection, "COMMODITY", LANTAVIA.Enums.ReturnTypes.ID, CStr(lngAltUOMCommodityID), LANTAVIA.Enums.ReturnTypes.NumField1, False, False) Then
                             clsChargeCommodity.CommodityID = lngAltUOMCommodityID
                         End If
                     End If
@@ -95,7 +95,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                         For Each typAddPricingCode In glColPricingCodes
                             typSearch = typAddPricingCode.AssignValuesToPricingCode(typConsignment, i)
                             typAddPricingCode.SetPricingTableID(LANTAVIA.Enums.enumPricingTableType.COMMODITY_CODE, typCollectiveCommodity.ChargeableCommodityID)
-                            typAddPricingCode.AssignToPricingSearch(typSearch, LANTAVIA.Enums.enumPricingTableType.NONE)
+                            typAddPricingCode.AssignToPricingSearch(typSearch, LANTAVIA.Enums.enumPricingTableType.None)
                             typTempSearch = CType(typSearch.Clone, LANTAVIA.Entities.cls_PricingSearch)
                             ' If the lookup fails for the line's own code, the line gets an empty
                             ' charge detail. If it fails for an add-on, that add-on is skipped.

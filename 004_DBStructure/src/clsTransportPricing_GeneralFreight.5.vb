@@ -277,7 +277,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                         decTotalCubic += typLine.Metrics.Cubic
                         _bAnyWeightBasedItems = True
                         typMainPricingCode.AssignValuesToPricingCode(typConsignment, CLng(iLine))                     'assign values to the pricing code object per line
-                        typMainPricingCode.SetPricingTableID(enumPricingTableType.PRICING_CALC_METHOD, clsParamVar.GetID(_typConnection, "PRICING_CALC_METHOD", 1, ReturnTypes.ID, False))
+                        typMainPricingCode.SetPricingTableID(enumPricingTableType.CalculationMethod, clsParamVar.GetID(_typConnection, "PRICING_CALC_METHOD", 1, ReturnTypes.ID, False))
                         bLineContainsCube = True
 
                     Next
@@ -311,7 +311,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
 
                     If typPricingCode IsNot typMainPricingCode Then
                         typPricingCode.AssignValuesToPricingCode(typConsignment, 0)
-                        typPricingCode.SetPricingTableID(enumPricingTableType.PRICING_CALC_METHOD, clsParamVar.GetID(_typConnection, "PRICING_CALC_METHOD", 1, ReturnTypes.ID, False))
+                        typPricingCode.SetPricingTableID(enumPricingTableType.CalculationMethod, clsParamVar.GetID(_typConnection, "PRICING_CALC_METHOD", 1, ReturnTypes.ID, False))
                         loadChargeLines = New Dictionary(Of Integer, cls_TMS_ConsignmentLine)
                         For iLine As Integer = 0 To typConsignment.ConsignmentLines.Length - 1
                             result = typConsignment.ConsignmentLines(iLine).CalcDescription
@@ -343,7 +343,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                         ' from the main pricing code, even while an associated code is being
                         ' priced. NONE falls back to SIMPLE_CHARGE, which takes the weight-based
                         ' Case Else below.
-                        eCalcMethod = CType(typMainPricingCode.GetFeedBackEnum(enumPricingTableType.PRICING_CALC_METHOD), ePricingCalculationMethod)
+                        eCalcMethod = CType(typMainPricingCode.GetFeedBackEnum(enumPricingTableType.CalculationMethod), ePricingCalculationMethod)
                         If eCalcMethod = ePricingCalculationMethod.NONE Then eCalcMethod = ePricingCalculationMethod.SIMPLE_CHARGE
                         'for each commodity line get the rate
                         For Each iLine As Integer In loadChargeLines.Keys

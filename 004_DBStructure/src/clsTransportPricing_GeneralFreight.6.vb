@@ -278,7 +278,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                 End If
 
                 If _typPricingDefaultVar.GetValue_DefaultValue("USE_MAX_WEIGHT_BY_CHARGE_UOM") = clsYesNoVar.Yes(_typConnection) AndAlso
-                   typCommodity.NumField1 = clsParamVar.GetID(_typConnection, "COMMODITY_CHARGE_METHOD", enumCommodityChargesMethod.BY_PALLET_SPACE, ReturnTypes.INTERNAL_ENUM, False) Then
+                   typCommodity.NumField1 = clsParamVar.GetID(_typConnection, "COMMODITY_CHARGE_METHOD", enumCommodityChargesMethod.BY_PALLET_SPACE, ReturnTypes.NumField1, False) Then
 
                     unitQty = typLine.PalletSpaces
 
@@ -370,13 +370,13 @@ Partial Public Class clsTransportPricing_GeneralFreight
                                 ' their status.
                                 Select Case clsConsignmentStatusVar.GetEnumValue(typConsignment.PhysicalStatusID, _typConnection)
                                     Case eConsignOperStatus.IMPORTED, eConsignOperStatus.RATE_REQUEST, eConsignOperStatus.HELD
-                                        typConsignment.PhysicalStatusID = Val(clsConsignmentStatusVar.GetValue(eConsignOperStatus.HELD, ReturnTypes.ALIAS, _typConnection))
+                                        typConsignment.PhysicalStatusID = Val(clsConsignmentStatusVar.GetValue(eConsignOperStatus.HELD, ReturnTypes.ID, _typConnection))
 
                                         Dim typException As New cls_TMS_CNImportExceptions
                                         With typException
                                             .LogWhen = Now
                                             .ErrorMessage = sMessage
-                                            .ConsignmentImportExceptionTypeID = clsParamVar.GetNumericValue(_typConnection, "CONSIGNMENT_IMPORT_EXCEPTION_TYPE", ReturnTypes.CODE, "EXCEED_MAX_DIMENSIONS_EXCEPTION", ReturnTypes.ALIAS, False, False)
+                                            .ConsignmentImportExceptionTypeID = clsParamVar.GetNumericValue(_typConnection, "CONSIGNMENT_IMPORT_EXCEPTION_TYPE", ReturnTypes.Code, "EXCEED_MAX_DIMENSIONS_EXCEPTION", ReturnTypes.ID, False, False)
                                         End With
                                         typConsignment.ConsignmentExceptions.Add(typException)
 

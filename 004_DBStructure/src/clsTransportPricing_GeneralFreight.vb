@@ -226,7 +226,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
 
 				' The flag is reset before the dimension check, so it reflects this run only.
 				typCalcClsConsignment.DimensionsExceededFlag = YesNoType.No
-				Dim exceedsDimension As Long = CLng(clsParamVar.GetNumericValue(_typConnection, "CONSIGNMENT_IMPORT_EXCEPTION_TYPE", ReturnTypes.NumericID, "EXCEED_MAX_DIMENSIONS_EXCEPTION", ReturnTypes.Name, False, False))
+				Dim exceedsDimension As Long = CLng(clsParamVar.GetNumericValue(_typConnection, "CONSIGNMENT_IMPORT_EXCEPTION_TYPE", ReturnTypes.Code, "EXCEED_MAX_DIMENSIONS_EXCEPTION", ReturnTypes.Description, False, False))
 				For Each ch As cls_TMS_CNImportExceptions In typConsignment.ConsignmentExceptions
 					If ch.ConsignmentImportExceptionTypeID = exceedsDimension Then
 						' Removing an item breaks the For Each enumerator, so the loop must
@@ -354,7 +354,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
 							' The pricing code name is added as a heading only when that code
 							' produced commodity detail.
 							If lineIterated.CommodityDetailDesc.Length > 1 Then
-								lineLeading.CommodityDetailDesc.AppendLine(clsParamVar.GetValue(_typConnection, "PRICING_CODE", ReturnTypes.Name, key, ReturnTypes.ID, False, False) & ":")
+								lineLeading.CommodityDetailDesc.AppendLine(clsParamVar.GetValue(_typConnection, "PRICING_CODE", ReturnTypes.Description, key, ReturnTypes.ID, False, False) & ":")
 							End If
 							lineLeading.CommodityDetailDesc.Append(lineIterated.CommodityDetailDesc)
 							' If any one code fails a line, the line and the consignment are
@@ -521,7 +521,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
 					bSkipEntry = True
 				End If
 
-				If clsParamVar.GetEnum(_typConnection, "CONSIGN_OPER_STATUS", typConsignment.PhysicalStatusID, ReturnTypes.MLText, False) = 14 AndAlso (typCurrentCode.eInternalPricingEnum = enumInternalPricingCode.TMSTransfer Or typCurrentCode.eInternalPricingEnum = enumInternalPricingCode.TMSTransferDelivery) Then
+				If clsParamVar.GetEnum(_typConnection, "CONSIGN_OPER_STATUS", typConsignment.PhysicalStatusID, ReturnTypes.NumField1, False) = 14 AndAlso (typCurrentCode.eInternalPricingEnum = enumInternalPricingCode.TMSTransfer Or typCurrentCode.eInternalPricingEnum = enumInternalPricingCode.TMSTransferDelivery) Then
 					typLine.CalcDescription.AppendLine(_typConnection.chlHandler.GetMLMessage("clsTransportPricing_GeneralFreight_7"))
 					typLine.PricedOK = YesNoType.Yes
 					bSkipEntry = True

@@ -314,12 +314,12 @@ Public Class clsUnitOfMeasure
             ' of 0 is tried again on the next call.
             If _lKGUOMID = 0 Then
                 _lKGTypeID = typConnection.prmParameters.GetParamID("UOM_TYPE", SearchParam_Types.ParamCodeParamDesc,
-                                             eUOMType.Weight_KG, SearchParam_SortByTypes.ParamCode)
+                                             eUOMType.Weight_KG, SearchParam_SortByTypes.Code)
 
                 ' Depends on _lKGTypeID from the previous step, so the order of the two
                 ' lookups matters.
                 _lKGUOMID = typConnection.prmParameters.GetParamID("UNIT_OF_MEASURE", SearchParam_Types.ParamCodeParamDesc,
-                                             _lKGTypeID, SearchParam_SortByTypes.ParamCode)
+                                             _lKGTypeID, SearchParam_SortByTypes.Code)
             End If
         Catch excError As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, excError)
@@ -344,7 +344,7 @@ Public Class clsUnitOfMeasure
                 End If
                 ' Turns the type ID into its parameter code so it can be compared with
                 ' eUOMType.Pallet.
-                lTypeParamID = clsParamVar.GetEnum(typConnection, "UOM_TYPE", typUOM.NumField1, ReturnTypes.ParamCode)
+                lTypeParamID = clsParamVar.GetEnum(typConnection, "UOM_TYPE", typUOM.NumField1, ReturnTypes.Code)
                 If lTypeParamID = eUOMType.Pallet Then
                     Return True
                 End If

@@ -171,7 +171,7 @@ ErrorHandler:
                _typSTKClientPrefs = New clsDefaultValueVar(typConnection, "STOCK_REQUIRED")
                ' The flag is only ever set to True here, so once the preference is on it stays on
                ' for this instance.
-               If CLng(Val(_typSTKClientPrefs.GetValue("SOH_REDUCE_BY_GRADED_STOCK", EnumReturnValue.Value))) = clsYesNoVar.GetValue(typConnection, YesNoType.ppE_Yes, ReturnTypes.ppE_Number_ID) Then
+               If CLng(Val(_typSTKClientPrefs.GetValue("SOH_REDUCE_BY_GRADED_STOCK", EnumReturnValue.Value))) = clsYesNoVar.GetValue(typConnection, YesNoType.ppE_Yes, ReturnTypes.ID) Then
                    _bReduceSOHbyGraded = True
                End If
 
@@ -355,7 +355,7 @@ ErrorHandler:
                End If
                drwNewRow.Item("UOMID") = clsProdAltUOM.GetProductSOH_UOMID(typConnection, lProductID)
                drwNewRow.Item("ParamUOMID") = typProduct.SOH_UOMID
-               drwNewRow.Item("UOMCode") = clsParamVar.GetValue(typConnection, "UNIT_OF_MEASURE", ReturnTypes.ppE_Number_ID, typProduct.SOH_UOMID, ReturnTypes.ppE_Code, False, False)
+               drwNewRow.Item("UOMCode") = clsParamVar.GetValue(typConnection, "UNIT_OF_MEASURE", ReturnTypes.ID, typProduct.SOH_UOMID, ReturnTypes.Code, False, False)
 			' On order combines purchase and manufacturing orders.
 			drwNewRow.Item("OnOrderQty") = gcmlFunction.RoundNumber(typProdWH.OnOrderQty + typProdWH.MFGOnOrderQty, 3)
 			drwNewRow.Item("FormulaID") = typProduct.FormulaID

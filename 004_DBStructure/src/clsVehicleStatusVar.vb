@@ -18,7 +18,7 @@ Public Class clsVehicleStatusVar
         End Try
     End Sub
 
-    Public Shared Function GetValue(ByVal eStatus As eFleetStatus, ByVal typConnection As IConnectionVars, Optional ByVal eField As ReturnTypes = ReturnTypes.GetDescription) As String
+    Public Shared Function GetValue(ByVal eStatus As eFleetStatus, ByVal typConnection As IConnectionVars, Optional ByVal eField As ReturnTypes = ReturnTypes.Description) As String
         Dim sStatusName As String = ""
         Try
             ' A failed load leaves the view Nothing, so the next call tries again; until then

@@ -1390,7 +1390,7 @@ Public Class clsWarehouse
             ' typDefault is passed ByVal, so an instance created here for a Nothing argument is
             ' used only for this call and does not reach the caller.
             If typDefault Is Nothing Then typDefault = New clsDefaultValueVar(typConnection, "WMS_GEN_DEFAULTS")
-            If typDefault.GetValue_DefaultValue("HIDE_ZERO_LINES") = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, LANTAVIA.Enums.ReturnTypes.enumID) Then
+            If typDefault.GetValue_DefaultValue("HIDE_ZERO_LINES") = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, LANTAVIA.Enums.ReturnTypes.ID) Then
                 chkHideZeroLines.Visible = True
                 ' The box is ticked only when the HIDE_ZERO_LINES hide value is set, the screen is
                 ' not in stock-order mode and the system type is WMS. Otherwise a visible box
@@ -1633,7 +1633,7 @@ Public Class clsWarehouse
             ' The prefix feature counts as on only when the USE_WAREHOUSE_ORDER_NUMBER_PREFIX
             ' value, converted with Val, equals the Yes ID. Any other value returns an empty
             ' prefix without querying the warehouse.
-            If Val(_typWarehouseDefaults.GetValue("USE_WAREHOUSE_ORDER_NUMBER_PREFIX", 1)) <> clsYesNoVar.GetValue(typConnection, YesNoType.Yes, LANTAVIA.Enums.ReturnTypes.enumID) Then Return sOrderNumberPrefix
+            If Val(_typWarehouseDefaults.GetValue("USE_WAREHOUSE_ORDER_NUMBER_PREFIX", 1)) <> clsYesNoVar.GetValue(typConnection, YesNoType.Yes, LANTAVIA.Enums.ReturnTypes.ID) Then Return sOrderNumberPrefix
 
             Dim sSQL As String = " SELECT TOP 1 OrderNumberPrefix FROM WMS_Warehouse "
             sSQL += " WHERE ID = " & lWarehouseID
@@ -1670,7 +1670,7 @@ Public Class clsWarehouse
             ' defaults.
             If lUserID <= 0 Then Return sOrderNumberPrefix
             If IsNothing(_typWarehouseDefaults) Then _typWarehouseDefaults = New clsDefaultValueVar(typConnection, "WAREHOUSE")
-            If Val(_typWarehouseDefaults.GetValue("USE_WAREHOUSE_ORDER_NUMBER_PREFIX", 1)) <> clsYesNoVar.GetValue(typConnection, YesNoType.Yes, LANTAVIA.Enums.ReturnTypes.enumID) Then Return sOrderNumberPrefix
+            If Val(_typWarehouseDefaults.GetValue("USE_WAREHOUSE_ORDER_NUMBER_PREFIX", 1)) <> clsYesNoVar.GetValue(typConnection, YesNoType.Yes, LANTAVIA.Enums.ReturnTypes.ID) Then Return sOrderNumberPrefix
             Dim sSQL As String = " SELECT WMS_Warehouse.OrderNumberPrefix "
             sSQL += " FROM [User] "
             ' Because this is an INNER JOIN, a user without a default warehouse, or whose default

@@ -10,6 +10,11 @@ Public Class clsWarehouseMainCosting
 
     Private _lMainPricingCodeID As Long
     Private _typConnection As LANTAVIA.Interfaces.IConnectionVars
+    Public WriteOnly Property Connection() As IConnectionVars Implements ICustomerOrderCostingInterface.Connection
+        Set(ByVal value As IConnectionVars)
+            _typConnection = value
+        End Set
+    End Property
     Private _typPricingDefaults As clsDefaultValueVar
 
 
@@ -21,7 +26,7 @@ Public Class clsWarehouseMainCosting
             ' The costing class passes "TSR" here and the pricing class passes "SR", so the two
             ' can resolve different pricing codes. Val turns non-numeric text into 0 rather than
             ' throwing.
-            _lMainPricingCodeID = Val(clsParamVar.GetValue(_typConnection, "PRICING_CODE", LANTAVIA.Enums.ReturnTypes.LongValue, "TSR", LANTAVIA.Enums.ReturnTypes.Value, False, False).ToString)
+            _lMainPricingCodeID = Val(clsParamVar.GetValue(_typConnection, "PRICING_CODE", LANTAVIA.Enums.ReturnTypes.Code, "TSR", LANTAVIA.Enums.ReturnTypes.ID, False, False).ToString)
 
             _typPricingDefaults = New clsDefaultValueVar(_typConnection, "PRICING")
 
@@ -43,7 +48,7 @@ Public Class clsWarehouseMainCosting
 
             'Check that pricing has not been switched off
 
-            If Val(_typPricingDefaults.GetValue("DISABLE_DOCUMENT_PRICING", LANTAVIA.Enums.EnumReturnValue.Value)) = Val(clsYesNoVar.GetValue(_typConnection, LANTAVIA.Enums.YesNoType.Yes, LANTAVIA.Enums.ReturnTypes.Value)) Then
+            If Val(_typPricingDefaults.GetValue("DISABLE_DOCUMENT_PRICING", LANTAVIA.Enums.EnumReturnValue.Value)) = Val(clsYesNoVar.GetValue(_typConnection, LANTAVIA.Enums.YesNoType.Yes, LANTAVIA.Enums.ReturnTypes.ID)) Then
                 ' Both sides go through Val, so the setting is compared with the Yes value as
                 ' numbers. Switched-off pricing counts as success, and the order is returned
                 ' without being passed on.
@@ -73,7 +78,7 @@ Public Class clsWarehouseMainCosting
 
             'Check that pricing has not been switched off
 
-            If Val(_typPricingDefaults.GetValue("DISABLE_DOCUMENT_PRICING", LANTAVIA.Enums.EnumReturnValue.Value)) = Val(clsYesNoVar.GetValue(_typConnection, LANTAVIA.Enums.YesNoType.Yes, LANTAVIA.Enums.ReturnTypes.Value)) Then
+            If Val(_typPricingDefaults.GetValue("DISABLE_DOCUMENT_PRICING", LANTAVIA.Enums.EnumReturnValue.Value)) = Val(clsYesNoVar.GetValue(_typConnection, LANTAVIA.Enums.YesNoType.Yes, LANTAVIA.Enums.ReturnTypes.ID)) Then
                 Calculate = True
                 Exit Function
             End If
@@ -101,6 +106,11 @@ Public Class clsWarehouseMainPricing
 
     Private _lMainPricingCodeID As Long
     Private _typConnection As LANTAVIA.Interfaces.IConnectionVars
+    Public WriteOnly Property Connection() As IConnectionVars Implements IStockOrderPricingInterface.Connection, ICustomerOrderPricingInterface.Connection
+        Set(ByVal value As IConnectionVars)
+            _typConnection = value
+        End Set
+    End Property
     Private _typPricingDefaults As clsDefaultValueVar
 
 
@@ -115,7 +125,7 @@ Public Class clsWarehouseMainPricing
 
                 _typConnection = typConnection
 
-                _lMainPricingCodeID = Val(clsParamVar.GetValue(_typConnection, "PRICING_CODE", LANTAVIA.Enums.ReturnTypes.LongValue, "SR", LANTAVIA.Enums.ReturnTypes.Value, False, False).ToString)
+                _lMainPricingCodeID = Val(clsParamVar.GetValue(_typConnection, "PRICING_CODE", LANTAVIA.Enums.ReturnTypes.Code, "SR", LANTAVIA.Enums.ReturnTypes.ID, False, False).ToString)
 
                 _typPricingDefaults = New clsDefaultValueVar(_typConnection, "PRICING")
 
@@ -159,7 +169,7 @@ Public Class clsWarehouseMainPricing
 
             'Check that pricing has not been switched off
 
-            If Val(_typPricingDefaults.GetValue("DISABLE_DOCUMENT_PRICING", LANTAVIA.Enums.EnumReturnValue.Value)) = Val(clsYesNoVar.GetValue(_typConnection, LANTAVIA.Enums.YesNoType.Yes, LANTAVIA.Enums.ReturnTypes.Value)) Then
+            If Val(_typPricingDefaults.GetValue("DISABLE_DOCUMENT_PRICING", LANTAVIA.Enums.EnumReturnValue.Value)) = Val(clsYesNoVar.GetValue(_typConnection, LANTAVIA.Enums.YesNoType.Yes, LANTAVIA.Enums.ReturnTypes.ID)) Then
                 Calculate = True
                 Exit Function
             End If
@@ -202,7 +212,7 @@ Public Class clsWarehouseMainPricing
 
             'Check that pricing has not been switched off
 
-            If Val(_typPricingDefaults.GetValue("DISABLE_DOCUMENT_PRICING", LANTAVIA.Enums.EnumReturnValue.Value)) = Val(clsYesNoVar.GetValue(_typConnection, LANTAVIA.Enums.YesNoType.Yes, LANTAVIA.Enums.ReturnTypes.Value)) Then
+            If Val(_typPricingDefaults.GetValue("DISABLE_DOCUMENT_PRICING", LANTAVIA.Enums.EnumReturnValue.Value)) = Val(clsYesNoVar.GetValue(_typConnection, LANTAVIA.Enums.YesNoType.Yes, LANTAVIA.Enums.ReturnTypes.ID)) Then
                 Calculate = True
                 Exit Function
             End If

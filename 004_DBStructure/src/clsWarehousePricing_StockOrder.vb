@@ -11,6 +11,11 @@ Public Class clsWarehousePricing_StockOrder
 
     Private _lPricingCodeID As Long = 0
     Private _typConnection As LANTAVIA.Interfaces.IConnectionVars
+    Public WriteOnly Property Connection() As IConnectionVars Implements IStockOrderPricingInterface.Connection
+        Set(ByVal value As IConnectionVars)
+            _typConnection = value
+        End Set
+    End Property
     Private _decTaxRate As Decimal = 0.0
     Private _typPricingDefaults As clsDefaultValueVar
     Private _typStockOrderDefault As clsDefaultValueVar
@@ -52,11 +57,11 @@ Public Class clsWarehousePricing_StockOrder
 
             Dim lTest As New List(Of Long)
 
-            lTest.Add(clsParamVar.GetID(_typConnection, "STOCK_ORDER_FIN_STATUS", 6, ReturnTypes.eID, False))
-            lTest.Add(clsParamVar.GetID(_typConnection, "STOCK_ORDER_FIN_STATUS", 5, ReturnTypes.eID, False))
-            lTest.Add(clsParamVar.GetID(_typConnection, "STOCK_ORDER_FIN_STATUS", 3, ReturnTypes.eID, False))
-            lTest.Add(clsParamVar.GetID(_typConnection, "STOCK_ORDER_FIN_STATUS", 4, ReturnTypes.eID, False))
-            lTest.Add(clsParamVar.GetID(_typConnection, "STOCK_ORDER_FIN_STATUS", 7, ReturnTypes.eID, False))
+            lTest.Add(clsParamVar.GetID(_typConnection, "STOCK_ORDER_FIN_STATUS", 6, ReturnTypes.ID, False))
+            lTest.Add(clsParamVar.GetID(_typConnection, "STOCK_ORDER_FIN_STATUS", 5, ReturnTypes.ID, False))
+            lTest.Add(clsParamVar.GetID(_typConnection, "STOCK_ORDER_FIN_STATUS", 3, ReturnTypes.ID, False))
+            lTest.Add(clsParamVar.GetID(_typConnection, "STOCK_ORDER_FIN_STATUS", 4, ReturnTypes.ID, False))
+            lTest.Add(clsParamVar.GetID(_typConnection, "STOCK_ORDER_FIN_STATUS", 7, ReturnTypes.ID, False))
 
             ' Orders in any of these financial statuses are logged and returned unchanged.
             If lTest.Contains(typStockOrder.FinancialStatusID) Then
@@ -72,7 +77,7 @@ Public Class clsWarehousePricing_StockOrder
             If typStockOrder Is Nothing Then Exit Function
 
             ' Both sides are compared numerically with Val, so a non-numeric setting reads as 0.
-            If Val(_typPricingDefaults.GetValue("DISABLE_DOCUMENT_PRICING", EnumReturnValue.eValue)) = Val(clsYesNoVar.GetValue(_typConnection, YesNoType.eYes, ReturnTypes.eCode)) Then
+            If Val(_typPricingDefaults.GetValue("DISABLE_DOCUMENT_PRICING", EnumReturnValue.eValue)) = Val(clsYesNoVar.GetValue(_typConnection, YesNoType.eYes, ReturnTypes.Code)) Then
                 Calculate = True
                 Exit Function
             End If
@@ -95,7 +100,7 @@ Public Class clsWarehousePricing_StockOrder
             Dim bApplyChargeTypeToWholeOrder As Boolean = False
 
             If typPricing.Contains(enumPricingTableType.PricingType_ChargeType_Link) Then
-                bApplyChargeTypeToWholeOrder = clsParamVar.GetFlag(_typConnection, "CHARGE_TYPE_FEATURES", ReturnTypes.eID, typStockOrder.ChargeTypeID, ReturnTypes.eParam_10, False)
+                bApplyChargeTypeToWholeOrder = clsParamVar.GetFlag(_typConnection, "CHARGE_TYPE_FEATURES", ReturnTypes.ID, typStockOrder.ChargeTypeID, ReturnTypes.FlagField1, False)
             End If
 
             If bApplyChargeTypeToWholeOrder Then
@@ -203,7 +208,7 @@ Public Class clsWarehousePricing_StockOrder
 
                     ' Param 9 of the service code holds a pricing code ID. When it is set, that
                     ' code prices the line instead of the document's pricing code.
-                    lServiceType = Val(clsParamVar.GetValue(_typConnection, "SERVICE_CODE", ReturnTypes.eCode, typStockOrderLine.ServiceID, ReturnTypes.eParam_09, False, False))
+                    lServiceType = Val(clsParamVar.GetValue(_typConnection, "SERVICE_CODE", ReturnTypes.Code, typStockOrderLine.ServiceID, ReturnTypes.ID, False, False))
 
                     If lServiceType > 0 Then
                         Dim typServicePricing As clsNewPricingCodeVariables = clsPricingCode.GetPricingCodeVars(lServiceType, _typConnection.chlHandler, _typConnection.prmParameters, False)
@@ -211,7 +216,7 @@ Public Class clsWarehousePricing_StockOrder
 
                         typPricingResult.SearchQuantity = typStockOrderLine.ServiceQuantity
 
-                        typServicePricing.AssignToPricingSearch(typPricingResult, typStockOrder.OrderDate, enumPricingTableType.NotApplicable)
+                        typServicePricing.AssignToPricingSearch(typPricingResult, typStockOrder.OrderDate, enumPricingTableType.None)
                         ePricingRetVal = typServicePricing.SearchPricingValues(typPricingResult, True, True, False)
 
                     Else
@@ -219,7 +224,7 @@ Public Class clsWarehousePricing_StockOrder
 
                         typPricingResult.SearchQuantity = typStockOrderLine.ServiceQuantity
 
-                        typPricing.AssignToPricingSearch(typPricingResult, typStockOrder.OrderDate, enumPricingTableType.NotApplicable)
+                        typPricing.AssignToPricingSearch(typPricingResult, typStockOrder.OrderDate, enumPricingTableType.None)
                         ePricingRetVal = typPricing.SearchPricingValues(typPricingResult, True, True, False)
                     End If
 
@@ -332,7 +337,7 @@ NextLine:
 
                 Dim typPricingFound As clsNewPricingCodeVariables
 
-                Dim lServiceType As Long = Val(clsParamVar.GetValue(_typConnection, "SERVICE_CODE", ReturnTypes.eCode, typStockOrderEC.ChargeID, ReturnTypes.eParam_09, False, False))
+                Dim lServiceType As Long = Val(clsParamVar.GetValue(_typConnection, "SERVICE_CODE", ReturnTypes.Code, typStockOrderEC.ChargeID, ReturnTypes.ID, False, False))
 
                 If lServiceType > 0 Then
                     typPricingFound = clsPricingCode.GetPricingCodeVars(lServiceType, _typConnection.chlHandler, _typConnection.prmParameters, False)
@@ -352,7 +357,7 @@ NextLine:
 
                 typPricingResult_total_EC.SearchQuantity = gcmlFunction.GetValue(typStockOrderEC.ChargeQuantity, -1)
 
-                typPricingFound.AssignToPricingSearch(typPricingResult_total_EC, typStockOrder.OrderDate, enumPricingTableType.NotApplicable)
+                typPricingFound.AssignToPricingSearch(typPricingResult_total_EC, typStockOrder.OrderDate, enumPricingTableType.None)
 
                 If bEffectiveDateSettingsRecorded Then
                     ' The current table search settings are copied before charging UOM is set to
@@ -506,7 +511,7 @@ NextEC:
         Try
             Dim bExists As Boolean = False
 
-            If clsParamVar.GetFlag(_typConnection, "SERVICE_CODE", ReturnTypes.eCode, lServiceCodeID, ReturnTypes.eParam_10, False) = False Then
+            If clsParamVar.GetFlag(_typConnection, "SERVICE_CODE", ReturnTypes.Code, lServiceCodeID, ReturnTypes.FlagField1, False) = False Then
                 'A normal charge so not added to the receipt charges.
                 Exit Function
             End If
@@ -521,8 +526,8 @@ NextEC:
                 If bExists = False Then
                     Dim typNewEC As New cls_StockOrderExtraCharges
                     typNewEC.ChargeID = lServiceCodeID
-                    typNewEC._ChargeCode = clsParamVar.GetValue(_typConnection, "SERVICE_CODE", ReturnTypes.eCode, lServiceCodeID, ReturnTypes.eParam_01, False, False)
-                    typNewEC._ChargeDesc = clsParamVar.GetValue(_typConnection, "SERVICE_CODE", ReturnTypes.eCode, lServiceCodeID, ReturnTypes.eParam_02, False, False)
+                    typNewEC._ChargeCode = clsParamVar.GetValue(_typConnection, "SERVICE_CODE", ReturnTypes.Code, lServiceCodeID, ReturnTypes.Code, False, False)
+                    typNewEC._ChargeDesc = clsParamVar.GetValue(_typConnection, "SERVICE_CODE", ReturnTypes.Code, lServiceCodeID, ReturnTypes.Description, False, False)
                     typNewEC.ChargeQuantity = 1
                     typNewEC.AutoPopulated = YesNoType.eYes
                     typNewEC.AutoPopulatedByContext = CInt(eContext)
@@ -570,7 +575,7 @@ NextEC:
             'Take into account all the extra charges already added to the document
             For Each ECAdded As cls_StockOrderExtraCharges In typExtraCharges
                 ' This also stores the flag on every charge as a side effect.
-                ECAdded._ApplyFuelLevy = clsParamVar.GetFlag(_typConnection, "SERVICE_CODE", ReturnTypes.eCode, ECAdded.ChargeID, ReturnTypes.eParam_12, False)
+                ECAdded._ApplyFuelLevy = clsParamVar.GetFlag(_typConnection, "SERVICE_CODE", ReturnTypes.Code, ECAdded.ChargeID, ReturnTypes.FlagField1, False)
                 If ECAdded._ApplyFuelLevy Then
                     decExtraChargesSubTotal += ECAdded.ChargeTotal
                 End If
@@ -581,7 +586,7 @@ NextEC:
             typPricingResult = typPricing.AssignValuesToPricingCode(typStockOrder, 0)
 
             'Always Search the whole document.
-            typPricing.AssignToPricingSearch(typPricingResult, typStockOrder.OrderDate, enumPricingTableType.NotApplicable)
+            typPricing.AssignToPricingSearch(typPricingResult, typStockOrder.OrderDate, enumPricingTableType.None)
             typPricingResult.SearchQuantity = decExtraChargesSubTotal
 
             If _bApplyFuelLevyToSubtotal = True Then
@@ -592,7 +597,7 @@ NextEC:
 
                 Dim typStockOrderEC As New cls_StockOrderExtraCharges
 
-                Dim typFuelLevyCharge As cls_Param = clsParamVar.GetClass(_typConnection, "SERVICE_CODE", ReturnTypes.eCode, _lFuelLevyChargeID, False)
+                Dim typFuelLevyCharge As cls_Param = clsParamVar.GetClass(_typConnection, "SERVICE_CODE", ReturnTypes.Code, _lFuelLevyChargeID, False)
 
                 typStockOrderEC.ChargeID = _lFuelLevyChargeID
                 ' Worked example: a base of 200 at 5 gives 10. ChargeRate holds the unrounded

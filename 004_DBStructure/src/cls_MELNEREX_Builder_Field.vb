@@ -109,7 +109,7 @@ Public Class cls_MELNEREX_Builder_Field
     ''' Currency columns also get a right-aligned header. FormatString is always overwritten with
     ''' DisplayFormat, even when that is empty. Errors go to the handler and are not rethrown.
     ''' </summary>
-    Public Sub ApplyDisplayFormat(ByVal colApplyTo As GridColumn, typConnection As IConnectionVars)
+    Public Sub ApplyDisplayFormat(ByVal colApplyTo As DevExpress.XtraGrid.Columns.GridColumn, typConnection As IConnectionVars)
         Try
             Select Case OverrallDataType(typConnection)
                 Case enumOverallDataType.Number

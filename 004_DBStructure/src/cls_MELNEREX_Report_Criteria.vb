@@ -17,7 +17,7 @@ Public Class cls_MELNEREX_Report_Criteria
     <cls_Sync.Field(sync:=True)>
     Public FieldAlias As String = ""
     <cls_Sync.Field(Sync:=True)>
-    Public SearchTypeEnum As enumSearchType = enumSearchType.Equals
+    Public SearchTypeEnum As enumSearchType = enumSearchType.Equal
     <cls_Sync.Field(sync:=True)>
     Public SearchString As String = ""
     <cls_Sync.Field(Sync:=True)>
@@ -345,7 +345,7 @@ Public Class cls_MELNEREX_Report_Criteria
         Public AppliesToText As Boolean
         Public AppliesToNumber As Boolean
         Public AppliesToDate As Boolean
-        Public SearchTypeEnum As enumSearchType = enumSearchType.Equals
+        Public SearchTypeEnum As enumSearchType = enumSearchType.Equal
 
         Public Function GetToolTipText(eval As enumOverallDataType) As String
             Select Case eval

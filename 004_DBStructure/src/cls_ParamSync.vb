@@ -425,4 +425,58 @@ Public Class cls_ParamSync
     End Function
 
 
+#Region "Members handed on to clsSync"
+
+    Public Function GetDataToSync(ByVal typConnection As IConnectionVars, ByVal syncConfig As cls_SyncConfig, ByVal chunkSize As Integer, ByVal lastSyncGUID As Guid, ByVal lastSyncID As Long, ByVal syncFilters As List(Of cls_Sync.SyncFilter), ByVal lastSyncDateTime As DateTimeOffset, ByVal bSyncByID As Boolean, Optional ByVal dteProcessStartTime As DateTimeOffset = Nothing) As cls_Sync.SyncResult Implements ISyncConfigMethod.GetDataToSync
+        Return GetDataToSync(typConnection, syncConfig, chunkSize, lastSyncGUID, lastSyncID, syncFilters, lastSyncDateTime, dteProcessStartTime, bSyncByID)
+    End Function
+
+    ''' <summary>
+    ''' The update of one row, with the parameters the class references (as SyncUpdate reads them).
+    ''' </summary>
+    Public Function GetSQL_Update(ByVal typConnection As IConnectionVars, ByVal row As DataRow, ByVal syncConfig As cls_SyncConfig, ByVal bSyncByID As Boolean) As String Implements ISyncConfigMethod.GetSQL_Update
+        Return GetSQL_Update(typConnection, New clsSync().GetReferenceParams(typConnection, syncConfig.ClassName), row, syncConfig, bSyncByID)
+    End Function
+
+    Public Function GetSQL_Get2PartKeyGUID(ByVal classField As cls_Sync.ClassField, ByVal syncConfig As cls_SyncConfig, ByRef stbExtraJoins As System.Text.StringBuilder, ByVal typConnection As IConnectionVars) As String Implements ISyncConfigMethod.GetSQL_Get2PartKeyGUID
+        Return New clsSync().GetSQL_Get2PartKeyGUID(classField, syncConfig, stbExtraJoins, typConnection)
+    End Function
+
+    Public Function CheckSQLColumnsExists(ByVal typConnection As IConnectionVars, ByVal syncConfig As cls_SyncConfig) As cls_Sync.SyncResult Implements ISyncConfigMethod.CheckSQLColumnsExists
+        Return New clsSync().CheckSQLColumnsExists(typConnection, syncConfig)
+    End Function
+
+    Public Function GetDBVersion(ByVal typConnection As IConnectionVars) As Decimal Implements ISyncConfigMethod.GetDBVersion
+        Return New clsSync().GetDBVersion(typConnection)
+    End Function
+
+    Public Function IsDBVersionInValid(ByVal serverVersion As Decimal, ByVal clientVersion As Decimal) As Boolean Implements ISyncConfigMethod.IsDBVersionInValid
+        Return New clsSync().IsDBVersionInValid(serverVersion, clientVersion)
+    End Function
+
+    Public Sub UpdateLastGetSyncDateTime(ByVal typConnection As IConnectionVars, ByVal syncConfig As cls_SyncConfig) Implements ISyncConfigMethod.UpdateLastGetSyncDateTime
+        Call New clsSync().UpdateLastGetSyncDateTime(typConnection, syncConfig)
+    End Sub
+
+    Public Sub UpdateLastGetSyncGUID(ByVal typConnection As IConnectionVars, ByVal syncConfig As cls_SyncConfig) Implements ISyncConfigMethod.UpdateLastGetSyncGUID
+        Call New clsSync().UpdateLastGetSyncGUID(typConnection, syncConfig)
+    End Sub
+
+    Public Sub UpdateLastGetSyncID(ByVal typConnection As IConnectionVars, ByVal syncConfig As cls_SyncConfig) Implements ISyncConfigMethod.UpdateLastGetSyncID
+        Call New clsSync().UpdateLastGetSyncID(typConnection, syncConfig)
+    End Sub
+
+    Public Sub UpdateLastPostSyncDateTime(ByVal typConnection As IConnectionVars, ByVal syncConfig As cls_SyncConfig) Implements ISyncConfigMethod.UpdateLastPostSyncDateTime
+        Call New clsSync().UpdateLastPostSyncDateTime(typConnection, syncConfig)
+    End Sub
+
+    Public Sub UpdateLastPostSyncGUID(ByVal typConnection As IConnectionVars, ByVal syncConfig As cls_SyncConfig) Implements ISyncConfigMethod.UpdateLastPostSyncGUID
+        Call New clsSync().UpdateLastPostSyncGUID(typConnection, syncConfig)
+    End Sub
+
+    Public Sub UpdateLastPostSyncID(ByVal typConnection As IConnectionVars, ByVal syncConfig As cls_SyncConfig) Implements ISyncConfigMethod.UpdateLastPostSyncID
+        Call New clsSync().UpdateLastPostSyncID(typConnection, syncConfig)
+    End Sub
+
+#End Region
 End Class

@@ -25,7 +25,7 @@ Partial Public Class frmPricing_Listing : Inherits LANTAVIA_DX_Controls.LANTAVIA
       _ePricingType = value
       Dim strFormType As String = "frmPricing"
       Dim strFormMidType As String = "_Listing"
-      Dim typPricingType As cls_Param = clsParamVar.GetClass(_typConnection, "PRICINGCODE_TYPE", LANTAVIA.Enums.ReturnTypes.Entity, _ePricingType, False)
+      Dim typPricingType As cls_Param = clsParamVar.GetClass(_typConnection, "PRICINGCODE_TYPE", LANTAVIA.Enums.ReturnTypes.Code, _ePricingType, False)
       If Not typPricingType Is Nothing Then
         Me.Text = typPricingType.Description
       Else
@@ -341,21 +341,21 @@ Partial Public Class frmPricing_Listing : Inherits LANTAVIA_DX_Controls.LANTAVIA
       ' Standard clears the customer table ID to 0, so no single customer's tables narrow the
       ' search.
       If rdoCustomer.Checked = True Then
-        clsPricingCodeVar.SetPricingTableID(LANTAVIA.Enums.enumPricingTableType.customer, txtPricingRef.ID)
+        clsPricingCodeVar.SetPricingTableID(LANTAVIA.Enums.enumPricingTableType.Debtor, txtPricingRef.ID)
         If txtPricingRef.ID > 0 Then
           ' Counts the tables that are not customer-type: with 3 tables of which 1 is customer, 3
           ' - 1 = 2 > 0, so the column info is built for the customer table type. Otherwise
           ' eTableType stays at its zero value from the earlier Nothing assignment.
-          If clsPricingCodeVar.CodeTablesList.Count - (From x In clsPricingCodeVar.CodeTablesList Where x.TableTypeEnum = LANTAVIA.Enums.enumPricingTableType.customer).ToList.Count > 0 Then
-            eTableType = LANTAVIA.Enums.enumPricingTableType.customer
+          If clsPricingCodeVar.CodeTablesList.Count - (From x In clsPricingCodeVar.CodeTablesList Where x.TableTypeEnum = LANTAVIA.Enums.enumPricingTableType.Debtor).ToList.Count > 0 Then
+            eTableType = LANTAVIA.Enums.enumPricingTableType.Debtor
           End If
         End If
       Else
-        clsPricingCodeVar.SetPricingTableID(LANTAVIA.Enums.enumPricingTableType.customer, 0)
+        clsPricingCodeVar.SetPricingTableID(LANTAVIA.Enums.enumPricingTableType.Debtor, 0)
       End If
 
       ' Prices are searched as of today's date, without the time.
-      clsPricingCodeVar.AssignToPricingSearch(typPricingSearch, Now.Date, LANTAVIA.Enums.enumPricingTableType.customer)
+      clsPricingCodeVar.AssignToPricingSearch(typPricingSearch, Now.Date, LANTAVIA.Enums.enumPricingTableType.Debtor)
 
       ' Both Visible and Show/Hide are set, so the quantity-break pane shows only for
       ' quantity-break pricing codes.
@@ -541,7 +541,7 @@ Partial Public Class frmPricing_Listing : Inherits LANTAVIA_DX_Controls.LANTAVIA
     Try
       InitialiseTextBox()
       ' This must be read before ListPricingCode, which passes it to the pricing code query.
-      _lCustomerTableID = _typConnection.prmParameters.GetParamID("PRICING_TABLE", LANTAVIA.Enums.SearchParam_Types.enumID, "CUSTOMER", LANTAVIA.Enums.SearchParam_SortByTypes.SortByCode)
+      _lCustomerTableID = _typConnection.prmParameters.GetParamID("PRICING_TABLE", LANTAVIA.Enums.SearchParam_Types.ID, "CUSTOMER", LANTAVIA.Enums.SearchParam_SortByTypes.SortByCode)
       ListPricingCode()
       ' This is cleared only after the first listing. If Load fails before here, the flag stays
       ' True and every later listing uses the ID-based overload.

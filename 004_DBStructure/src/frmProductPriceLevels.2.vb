@@ -31,7 +31,6 @@ Partial Public Class frmProductPriceLevels
     Private _eSystemType As LANTAVIA.Enums.e_SystemType = LANTAVIA.Enums.e_SystemType.Trader
     Private _lLastPurchaseCostID As Long = 0
     Private _bInitialised As Boolean = True
-    Private _bExitOnUpdate = False
 
     Public Property Mode() As LANTAVIA.Enums.enumFormOpeningMode
         Get

@@ -13,7 +13,6 @@ Imports LANTAVIAGrid
 Partial Public Class frmProductPriceLevels
     Inherits LANTAVIA_DX_Controls.LANTAVIA_DX_Form
 
-    Private _bExitOnUpdate As Boolean
 
     Private Sub SetTableStyle()
         Try

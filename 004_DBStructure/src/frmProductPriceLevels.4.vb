@@ -15,7 +15,7 @@ Partial Public Class frmProductPriceLevels
         Try
             ' This only ever sets the flag to True, so once set it stays on for the life of the
             ' form.
-            If _typDefaultValueVar.GetValue_DefaultValue("PRICE_SALES_AND_ALTSALES_UOM_ONLY") = clsYesNoVar.GetValue(_typConnection, LANTAVIA.Enums.YesNoType.YesNoVar_Yes, LANTAVIA.Enums.ReturnTypes.YesNoVar_Value) Then
+            If _typDefaultValueVar.GetValue_DefaultValue("PRICE_SALES_AND_ALTSALES_UOM_ONLY") = clsYesNoVar.GetValue(_typConnection, LANTAVIA.Enums.YesNoType.YesNoVar_Yes, LANTAVIA.Enums.ReturnTypes.ID) Then
                 _bPriceSalesAndAltSalesUOMsOnly = True
             End If
             ' Before initialisation the method returns an empty string.
@@ -77,7 +77,7 @@ Partial Public Class frmProductPriceLevels
                 End If
                 ' Under the last-purchase display method the last cost depends on whether the item
                 ' is made, bought or both; otherwise the last landed cost is used.
-                If _lLastPurchaseCostID = Val(clsCostDisplayMethodVar.GetValue(LANTAVIA.Enums.EnumCostDiplayMethod.CostDisplayMethod_LastPurchase, _typConnection, LANTAVIA.Enums.ReturnTypes.YesNoVar_Value)) Then
+                If _lLastPurchaseCostID = Val(clsCostDisplayMethodVar.GetValue(LANTAVIA.Enums.EnumCostDiplayMethod.CostDisplayMethod_LastPurchase, _typConnection, LANTAVIA.Enums.ReturnTypes.ID)) Then
                     If bProductCodeIsLargestDescendingUOM Then
                         sSQL.AppendLine(" , ( dbo.ConvertToProductUOM( P.ID , PAU.UOMID ")
                     End If

@@ -45,4 +45,18 @@ Partial Class frmPromotionPrice
     Friend WithEvents grdDiscountProducts As LANTAVIAGrid.XtraDBGrid
     Friend WithEvents gdvDiscountProducts As LANTAVIAGrid.XtraDBGridView
     Friend WithEvents rdoMultiSupply As LANTAVIA_DX_Controls.LANTAVIA_DX_RadioButton
+    Friend WithEvents tabDetails As LANTAVIA_DX_Controls.LANTAVIA_DX_Tab
+    Friend WithEvents tabQualifying As LANTAVIA_DX_Controls.LANTAVIA_DX_TabPage
+    Friend WithEvents tabDiscount As LANTAVIA_DX_Controls.LANTAVIA_DX_TabPage
+    Friend WithEvents rdoAllProducts As LANTAVIA_DX_Controls.LANTAVIA_DX_RadioButton
+    Friend WithEvents rdoProductStyle As LANTAVIA_DX_Controls.LANTAVIA_DX_RadioButton
+    Friend WithEvents txtProductStyle As LANTAVIA_DX_Controls.LANTAVIA_DX_Textbox_Advanced
+    Friend WithEvents btnBrowseProductStyle As LANTAVIA_DX_Controls.LANTAVIA_DX_Button
+    Friend WithEvents rdoSupplyAltProductStyle As LANTAVIA_DX_Controls.LANTAVIA_DX_RadioButton
+    Friend WithEvents txtSupplyAltProductStyle As LANTAVIA_DX_Controls.LANTAVIA_DX_Textbox_Advanced
+    Friend WithEvents btnSupplyAltProductStyle As LANTAVIA_DX_Controls.LANTAVIA_DX_Button
+    Friend WithEvents rdoSupplyAltAmount As LANTAVIA_DX_Controls.LANTAVIA_DX_RadioButton
+    Friend WithEvents pnlSupplyAltDiscountPer As LANTAVIA_DX_Controls.LANTAVIA_DX_Panel
+    Friend WithEvents pnlDiscountPer As LANTAVIA_DX_Controls.LANTAVIA_DX_Panel
+    Friend WithEvents Panel1 As LANTAVIA_DX_Controls.LANTAVIA_DX_Panel
 End Class

@@ -25,6 +25,16 @@ Partial Public Class frmPromotionPrice
 
 	Private _typConnection As LANTAVIA.Interfaces.IConnectionVars
 
+	Public Sub New(ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars)
+		MyBase.New()
+
+		_typConnection = typConnection
+
+		' This call is required by the Windows Form Designer.
+		InitializeComponent()
+
+	End Sub
+
 	Private Sub LoadCustExclDeliveryRunDets(bAlwaysBrowse As Boolean)
 		Try
 
@@ -359,8 +369,8 @@ Partial Public Class frmPromotionPrice
 					' Picking a product also sets the row's unit to that product's sales unit,
 					' replacing any unit entered earlier.
 					.Item("UOMID") = typProd.Sales_UOMID
-					.Item("UOMCode") = clsParamVar.GetValue(_typConnection, "UNIT_OF_MEASURE", LANTAVIA.Enums.ReturnTypes.iCode, typProd.Sales_UOMID,
-																								LANTAVIA.Enums.ReturnTypes.iDescription, False, False)
+					.Item("UOMCode") = clsParamVar.GetValue(_typConnection, "UNIT_OF_MEASURE", LANTAVIA.Enums.ReturnTypes.Code, typProd.Sales_UOMID,
+																								LANTAVIA.Enums.ReturnTypes.Description, False, False)
 					' The open editor is updated so that it shows the resolved code, not the text
 					' that was typed.
 					If gdvProducts.ActiveEditor IsNot Nothing Then

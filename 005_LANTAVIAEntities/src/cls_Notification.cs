@@ -19,6 +19,6 @@ namespace LANTAVIA.Entities
         public long NotificationDeliveryTypeID { get; set; }
         public int EventTypeID { get; set; }
         public DateTime NotificationDate { get; set; }
-        public string EventGroupGuid { get; set; } = "";
+        public Guid EventGroupGuid { get; set; }
     }
 }

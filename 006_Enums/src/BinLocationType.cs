@@ -10,4 +10,6 @@ public enum BinLocationType
     WorkInProgress = 5,
     CrossDock = 6,
     DropShip = 7,
+    // Members the callers use that the list above did not hold.
+    WIP = 8, enmWIP_Location = 9, Inventory_Adjustments = 10, Outstanding = 11
 }

@@ -26,5 +26,12 @@ public enum StockTransType
     STOCKRETURN = 20,
     KITASSEMBLY = 21,
     PALLETADJUST = 22,
-    CONSOLIDATED = 23
+    CONSOLIDATED = 23,
+    // Names the callers use for the members above.
+    Receive_ReverseDespatch = REVERSEDESPATCH, Receipt = STOCKRECEIPT,
+    // Members the callers use that the list above did not hold.
+    Adjust_LocationTransfer = 24, WH_Batch_Increase = 25, ReturnedForRelease = 26, MFG = MFGJOBISSUE,
+    Sale_Despatch = STOCKDESPATCH, Return_ReverseReceipt = 29, tSTKJOBCOMPLETE = MFGJOBCOMPLETION, Subtraction = STOCKDESPATCH,
+    Issue_ = 32, Pick_Out = STOCKPICK, PO = STOCKRECEIPT, POD = REVERSEDESPATCH, Sales = STOCKDESPATCH, Return_ReverseDelivery = 37,
+    Despatch_Void = 38, Put_Away_Rollback = 39, Manufacturing_Consumption = MFGJOBISSUE, SMT = STOCKMOVEMENT
 }

@@ -34,4 +34,6 @@ public enum eBASCategories
     _007 = 32,
     _07C = 33,
     _07D = 34,
+    // Names the callers use for the members above.
+    Zahlungsbedingungen = G14, Mahnstopp = G18
 }

@@ -1,5 +1,7 @@
+namespace LANTAVIA.Enums;
+
 /// <summary>
-/// Value 2 is skipped; the numbering runs from 1 through 15 with that one gap.
+/// Value 2 is skipped; the numbering runs from 1 through 21 with that one gap.
 /// </summary>
 public enum eBarcodeScanAction
 {
@@ -16,5 +18,8 @@ public enum eBarcodeScanAction
     CustDespatch = 12,
     ConsignmentNoteScan = 13,
     OntoTransportPackage = 14,
-    RemoveFromTransportPackage = 15
+    RemoveFromTransportPackage = 15,
+    // Members the callers use that the list above did not hold.
+    DelPerformed = 16, SignOff = 17, NotPickedUp_By_Driver = 18, iTrackingDelivered = 19,
+    AllocateBarcodeFromToDepot = 20, Sort_Bin = 21
 }

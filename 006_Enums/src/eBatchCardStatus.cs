@@ -15,5 +15,10 @@ public enum eBatchCardStatus
     eCompleteBatchCardStatus = Completed, eInProductionBatchCardStatus = InProgress,
     Created = Entered, Produced = Completed,
     // No status yet; 0 has no other name.
-    NotSet = 0
+    NotSet = 0,
+    // Members the callers use that the list above did not hold.
+    PENDING = 8, SCHEDULED = 9, Forced = 10, Hold = 11, Schedule = 12,
+    eClosedBatchCardStatus = 13, eConfirmedBatchCardStatus = 14,
+    // Members the callers use that the list above did not hold.
+    RELEASED_FOR_USE = 15
 }

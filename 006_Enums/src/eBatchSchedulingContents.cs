@@ -10,4 +10,9 @@ public enum eBatchSchedulingContents
     MoveWholeBatchCards = 6,
     MoveAllRelatedBatchCards = 7,
     ConfirmRealSchedule = 10,
+    // Names the callers use for the members above.
+    NotSet = Undefined, eMasterBatchAll = MasterBatchLevel,
+    // Members the callers use that the list above did not hold.
+    FirstShiftOnly = 11, CompletionSchedulesOnly = 12, NoWrite = 13, SingleWCOnly = 14,
+    SingleShiftOnly = 15, BATCH_CARDS_AND_PROCESSES = 16, BatchSchedule = 17
 }

@@ -8,5 +8,7 @@ public enum eBatchSchedulingType
     ForceIntoSingleShift = 2,
     MoveAnyExistingForward = 3,
     // Names the callers use for the members above.
-    Not_Set = Undefined
+    Not_Set = Undefined,
+    // Members the callers use that the list above did not hold.
+    MasterBatchSchedule = 4, eBatchCardsOnly = 5, eClearSchedules = 6
 }

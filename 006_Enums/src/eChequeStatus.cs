@@ -8,4 +8,6 @@ public enum eChequeStatus
     Used = 3,
     Void = 4,
     Cancelled = 5,
+    // Members the callers use that the list above did not hold.
+    Current = 6
 }

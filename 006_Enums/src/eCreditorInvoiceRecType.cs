@@ -9,5 +9,7 @@ public enum eCreditorInvoiceRecType
     ServiceAdjustment = 3,
     Template = 4,
     // Names the callers use for the members above.
-    Creditnote = AdjustmentNote, Adjustment = AdjustmentNote
+    Creditnote = AdjustmentNote, Adjustment = AdjustmentNote,
+    // Members the callers use that the list above did not hold.
+    tCreditNoteGLVat = 5, WorkingInvoice = 6
 }

@@ -12,5 +12,7 @@ public enum eCustOrdFinancialStatus
     Processed = 7,
     NonInvoiceable = 8,
     // Names the callers use for the members above.
-    eSelected_For_Invoicing = ReadyToInvoice
+    eSelected_For_Invoicing = ReadyToInvoice,
+    // Members the callers use that the list above did not hold.
+    In_Accounts = 9, Posted = 10
 }

@@ -13,5 +13,7 @@ public enum eDebtorAcctTxnAgeing
     eThirtyDays = ThirtyDays, eSixtyDays = SixtyDays, eNinetyDays = NinetyDays,
     eCurrent = Current,
     // Names the callers use for the members above.
-    eHundredTwentyDays = OneTwentyPlusDays
+    eHundredTwentyDays = OneTwentyPlusDays,
+    // Members the callers use that the list above did not hold.
+    eLastYear = 5
 }

@@ -11,5 +11,7 @@ public enum eDebtorUpdateMovementTypes
     WithholdingTax = 6,
     Adjustments = 7,
     // Names the callers use for the members above.
-    CashReceipts = Receipts
+    CashReceipts = Receipts,
+    // Members the callers use that the list above did not hold.
+    UnallocatedCash = 8
 }

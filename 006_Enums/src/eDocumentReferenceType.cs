@@ -40,5 +40,9 @@ public enum eDocumentReferenceType
     CreditorInvoice = Creditor_Invoice, CreditorAdjustmentNote = Creditor_AdjustmentNote,
     // Names the callers use for the members above.
     CashReceipt = Debtor_Receipt, PromptPay = PromptPayment,
-    CreditorAutoEFT = Creditor_Payment_AutoEFT
+    CreditorAutoEFT = Creditor_Payment_AutoEFT,
+    // Members the callers use that the list above did not hold.
+    Creditor = 32,
+    // Members the callers use that the list above did not hold.
+    CashJournal = 33
 }

@@ -4,4 +4,6 @@
 public enum eEDIProcessingType
 {
     StockMovement = 1,
+    // Members the callers use that the list above did not hold.
+    Empty = 2
 }

@@ -17,5 +17,7 @@ public enum eEmailAttachFileType
     XLSX = 11,
     HTML = 12,
     // Names the callers use for the members above.
-    textCSV = CSV, textPlain = TXT, PDFOctect = PDF
+    textCSV = CSV, textPlain = TXT, PDFOctect = PDF,
+    // Members the callers use that the list above did not hold.
+    Excel = 13
 }

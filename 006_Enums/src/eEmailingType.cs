@@ -11,4 +11,6 @@ public enum eEmailingType
     DepotNonDeliveryAlert = 6,
     DefaultEmailingType = 7,
     SMSFailureEmail = 8,
+    // Members the callers use that the list above did not hold.
+    Outsource = 9
 }

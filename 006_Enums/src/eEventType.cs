@@ -33,5 +33,16 @@ public enum eEventType
     StockOrderReceipted = 202,
     PutawayIssued = 203,
     // Names the callers use for the members above.
-    CONSIGNMENT_CREATED = ConsignmentCreated, StockOrder_Receipted = StockOrderReceipted
+    CONSIGNMENT_CREATED = ConsignmentCreated, StockOrder_Receipted = StockOrderReceipted,
+    // Members the callers use that the list above did not hold.
+    Generic = 204, Charge = 205, Pickup = 206, InTransit = 207, InProcess = 208, Delivery = 209,
+    DeliveryRun = 210, LinehaulDepart = 211, LinehaulArrive = 212, StockOrderAdded = 213,
+    StockOrderClosed = 214, CustomerOrderAdded = 215, CustomerOrderClosed = 216,
+    CreateStockOrder = 217, ChangeCurrentWarehouse = 218, Putaway = 219,
+    WarehouseLocationChange = 220, CreateConsignment = 221, CreateCustomerOrder = 222,
+    TaskCompleted = 223, NoPickupQty = 224, NoPickupZero = 225, NoPickupOvers = 226,
+    ExchangeableItemCollected = 227, ConsignPickupUndelivered = 228,
+    StockTransferToDespatchArea = 229, TransportPackageAddToOutboundManifest = 230,
+    TransportPackageAddToLinehaulManifest = 231, PUTAWAY_COMPLETED = 232,
+    Tbl_Event_ConsignmentPODed = 233
 }

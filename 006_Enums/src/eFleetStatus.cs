@@ -11,4 +11,8 @@ public enum eFleetStatus
     Stolen = 6,
     Retired = 8,
     Sold = 9,
+    // Members the callers use that the list above did not hold.
+    NotAssigned = 10, NoLongerOnManifest = 11,
+    // Members the callers use that the list above did not hold.
+    OnRoad = 12
 }

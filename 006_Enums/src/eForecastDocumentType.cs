@@ -1,5 +1,5 @@
 /// <summary>
-/// Runs from 1 to 13 with no gaps; the forecast kinds follow the actual document kinds.
+/// Runs from 1 to 15 with no gaps; the forecast kinds follow the actual document kinds.
 /// </summary>
 public enum eForecastDocumentType
 {
@@ -16,4 +16,6 @@ public enum eForecastDocumentType
     BatchForecastIssue = 11,
     BatchForecastComp = 12,
     DailyAvarageForecast = 13,
+    // Members the callers use that the list above did not hold.
+    Product = 14, Stock = 15
 }

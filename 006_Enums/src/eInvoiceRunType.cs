@@ -1,5 +1,5 @@
 /// <summary>
-/// Runs from 1 to 12 with no gaps. Manual run kinds are spread through the list rather than grouped
+/// Runs from 1 to 19 with no gaps (UNKNOWN is 0). Manual run kinds are spread through the list rather than grouped
 /// together.
 /// </summary>
 public enum eInvoiceRunType
@@ -18,5 +18,8 @@ public enum eInvoiceRunType
     Manual_Template = 12,
     // Names the callers use for the members above.
     WMS = WMS_Invoice, WarehouseInvoice = WMS_Invoice, TMS = Consignment,
-    ConsignmentInvoice = Consignment
+    ConsignmentInvoice = Consignment,
+    // Members the callers use that the list above did not hold.
+    InterimTMSPreInvoice = 13, UNKNOWN = 0, WMS_Deliveries = 14, EPOD = 15, Meridian = 16,
+    Standard_invoice = 17, SalesOrder_Confirmation = 18, BoxClientWMS = 19
 }

@@ -11,4 +11,7 @@ public enum eJournalReviewProcessStatus
     Corrected = 5,
     Correcting = 6,
     Correcting_Posted = 7,
+    // Members the callers use that the list above did not hold.
+    NEW_UNIDENTIFIED_DOCUMENT = 8, NEW_IDENTIFIED_DOCUMENT = 9, PREVIEW = 10,
+    MANUAL_CORRECTION_PASSED = 11
 }

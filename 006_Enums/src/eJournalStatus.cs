@@ -9,5 +9,7 @@ public enum eJournalStatus
     Distributed = 3,
     // Names the callers use for the members above.
     JS_CANCELLED = Cancelled, JS_DISTRIBUTED = Distributed, JS_ENTERED = Entered,
-    JS_UPDATED = Updated
+    JS_UPDATED = Updated,
+    // Members the callers use that the list above did not hold.
+    Saved = 4, Reversed = 5, Open = 6
 }

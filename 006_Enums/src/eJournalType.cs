@@ -1,5 +1,5 @@
 /// <summary>
-/// Runs from 1 to 20 with no gaps. Reversal kinds such as GeneralJournalReverse and
+/// Runs from 1 to 25 with no gaps. Reversal kinds such as GeneralJournalReverse and
 /// PayrollJournal_Reverse have their own numbers, so each journal kind maps to exactly one value.
 /// </summary>
 public enum eJournalType
@@ -27,5 +27,10 @@ public enum eJournalType
     // Names the callers use for the members above.
     YearEndJournal = YearEnd, EOY_JOURNAL = YearEnd, CreditorsInvoices = CreditorInvoices,
     Depreciation = AssetDepreciation, CreditorsDebitNote = CreditorAdjustmentNote,
-    ManualInventory = Inventory
+    ManualInventory = Inventory,
+    // Names the callers use for the members above.
+    CashbookReceipts = CashReceipt,
+    // Members the callers use that the list above did not hold.
+    BankReconciliation = 21, ManualBAS = 22, CashbookImports = 23, CashbookPayments = 24,
+    EndOfJournalReview = 25
 }

@@ -10,4 +10,8 @@ public enum eMasterBatchStatus
     Completed = 4,
     Proposed = 6,
     ForecastProposed = 7,
+    // Members the callers use that the list above did not hold.
+    Forced = 8, Hold = 9, Awaiting_Batch_Cards = 10, PENDING = 11, Ready = 12,
+    // Members the callers use that the list above did not hold.
+    EXTRA = 13
 }

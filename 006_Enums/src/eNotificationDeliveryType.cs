@@ -8,4 +8,6 @@ public enum eNotificationDeliveryType
     SMS = 3,
     API = 4,
     FTP = 5,
+    // Members the callers use that the list above did not hold.
+    File = 6, LiveImaging = 7, LiveWebservices = 8, ATTACHMENTS = 9
 }

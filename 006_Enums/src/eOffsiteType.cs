@@ -5,4 +5,6 @@ public enum eOffsiteType
 {
     Depot = 1,
     Yard = 2,
+    // Members the callers use that the list above did not hold.
+    Offsite = 3
 }

@@ -10,4 +10,7 @@ public enum ePNDForm
     PNDForm2a = 5,
     PNDForm3a = 6,
     PNDForm53 = 7,
+    // Names the callers use for the members above.
+    ภงด_1ก = PNDForm1a, ภงด_1ก_Expatration = PNDForm1aEx, ภงด_2 = PNDForm2, ภงด_3 = PNDForm3,
+    ภงด_2ก = PNDForm2a, ภงด_3ก = PNDForm3a, ภงด_53 = PNDForm53
 }

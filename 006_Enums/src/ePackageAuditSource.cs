@@ -8,4 +8,6 @@ public enum ePackageAuditSource
     Web = 3,
     WebAPI = 4,
     Mobility = 5,
+    // Members the callers use that the list above did not hold.
+    EziLogisticNG = 6, PDA = 7, Manifest = 8
 }

@@ -10,4 +10,6 @@ public enum ePackageDocType
     PurchaseCredit = 5,
     CustomerOrder = 6,
     StockReceipt = 7,
+    // Members the callers use that the list above did not hold.
+    StockTransfer = 8
 }

@@ -46,6 +46,12 @@ public enum ePurchaseCostMethod
 	RatePerWeightUnit                           =	26,
 	RatePerVolumeUnit                           =	27,
 	RatePerLengthUnit                           =	28,
+	// Names the callers use for the members above.
+	Weight = RatePerWeightUnit, Volume = RatePerVolumeUnit, Length = RatePerLengthUnit,
+	// Members the callers use that the list above did not hold.
+	ExtCostofItemsFromPO = 29, ExtChargeTotal = 30, TotalCost = 31, PercentOfCostOfGoods = 32,
+	PercentofTotalCost = 33, PercentOfpreviousLevels = 34, FlatRate = 35, NumOfLines = 36,
+	Qty = 37
 }
 
 /// <summary>
@@ -60,7 +66,7 @@ public enum ePurchaseOrderType
 	Repair              = 5,
 	Special             = 6,
     /// <summary>
-    /// Values run from 1 to 10 with no gaps, and the numbers are stored, so new types must take new
+    /// Values run from 1 to 11 with no gaps, and the numbers are stored, so new types must take new
     /// numbers.
     /// </summary>
     IndirectMaterials   = 7,
@@ -68,7 +74,9 @@ public enum ePurchaseOrderType
     Indent              = 9,
     StockTransfer       = 10,
 	// Names the callers use for the members above.
-	eTransfer = StockTransfer
+	eTransfer = StockTransfer,
+	// Members the callers use that the list above did not hold.
+	eCash = 11
 }
 
 /// <summary>
@@ -82,6 +90,10 @@ public enum ePurchaseOrderStatus
     Authorised      = 4,
     Forecast        = 5,
     PartReceived    = 6,
+    // Members the callers use that the list above did not hold.
+    CONFIRMED = 7, PRE_AUTHORISED = 8,
+    // Members the callers use that the list above did not hold.
+    AllocatedToHeader = 9
 }
 
 /// <summary>
@@ -127,7 +139,9 @@ public enum ePurchaseCreditStatus
 	PickJobGenerated	= 4,
 	Despatched			= 6,
 	Completed			= 7,
-	Cancelled			= 8
+	Cancelled			= 8,
+	// Members the callers use that the list above did not hold.
+	ReadyToPrint = 9, InProgress = 10, None = 0, NoChange = 11
 }
 
 /// <summary>
@@ -159,7 +173,9 @@ public enum ePurchaseCreditFinStatus
 public enum ePurchaseCreditCharged
 {
 	Customer = 1,
-	Supplier = 2
+	Supplier = 2,
+	// Members the callers use that the list above did not hold.
+	undefined = 0
 }
 
 public enum ePurchasePriceCalcType

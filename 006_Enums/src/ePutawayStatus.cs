@@ -9,5 +9,7 @@ public enum ePutawayStatus
 	PickSlipPrinted	    = 1,
 	Issued			    = 2,
 	Cancelled		    = 3,
-    InProgress          = 4
+    InProgress          = 4,
+	// Members the callers use that the list above did not hold.
+	Complete = 5, NotStarted = 6
 }

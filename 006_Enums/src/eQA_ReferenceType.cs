@@ -28,5 +28,7 @@ public enum eQA_ReferenceType
     DriverCompleteManifest      = 25,
     ShiftStart                  = 26,
     ShiftEnd                    = 27,
-    StockOrder                  = 28
+    StockOrder                  = 28,
+    // Members the callers use that the list above did not hold.
+    Manifest = 29, Completion = 30, Departure = 31, Arrival = 32, VehicleDelivery = 33
 }

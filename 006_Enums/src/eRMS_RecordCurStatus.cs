@@ -14,5 +14,7 @@ public enum eRMS_RecordCurStatus
     TransferPick    = 9,
     Disposed        = 10,
     // Names the callers use for the members above.
-    In_Warehouse = InStorage
+    In_Warehouse = InStorage,
+    // Members the callers use that the list above did not hold.
+    Unassigned = 11
 }

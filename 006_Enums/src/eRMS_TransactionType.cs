@@ -40,5 +40,7 @@ public enum eRMS_TransactionType
     TfrCompleteDescendant       = 113,
     TfrCancelDescendant         = 114,
     PickProcessDescendant       = 115,
-    PutAwayProcessDescendant    = 116
+    PutAwayProcessDescendant    = 116,
+    // Members the callers use that the list above did not hold.
+    Transfer_Multiple_Locations = 117
 }

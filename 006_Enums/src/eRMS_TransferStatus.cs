@@ -12,5 +12,8 @@ public enum eRMS_TransferStatus
     Receipted       = 8,
     Completed       = 9,
     // Names the callers use for the members above.
-    Canceled = Cancelled
+    Canceled = Cancelled,
+    // Members the callers use that the list above did not hold.
+    Complete3 = 10, Complete1 = 11, Pending_Pick_Putaway = 12, Complete_Pick_Putaway = 13,
+    Incomplete_Pick_Putaway = 14, Incomplete_Transfer = 15
 }

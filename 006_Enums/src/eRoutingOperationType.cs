@@ -12,5 +12,7 @@ public enum eRoutingOperationType
 	/// for edits.
 	/// </summary>
 	STDComment	    = 2,
-	FreeComment	    = 3
+	FreeComment	    = 3,
+	// Members the callers use that the list above did not hold.
+	eUnknown = 4
 }

@@ -24,5 +24,7 @@ public enum eSalesOrdFinancialStatus
     // Names the callers use for the members above.
     IsInvoiced = Invoiced,
     // Names the callers use for the members above.
-    SalesOrderInvoicedComplete = Invoiced
+    SalesOrderInvoicedComplete = Invoiced,
+    // Members the callers use that the list above did not hold.
+    NonFinancial = 10, Backordered = 11, COMPLETED = 12
 }

@@ -18,5 +18,12 @@ public enum eSalesOrdPhysicalStatus
     Forecast		    = 9,
     InTransit           = 10,
     // Names the callers use for the members above.
-    eORDER_DESPATCHED = Despatched
+    eORDER_DESPATCHED = Despatched,
+    // Members the callers use that the list above did not hold.
+    Quote = 11, eAWAITING_DESPATCH = 12, ABSORBED_PRODUCTION = 13, CREATE_NEW = 14,
+    NOT_APPROVED = 15, Picking = 16, CreditHold = 17, Ready = 18, Unknown = 0,
+    PARTIAL_DESPATCH = 19, SELLER_REQUEST_STOCK = 20, AWAITING_STOCK = 21, SHIP_OK = 22,
+    NEW_ORDER = 23,
+    // Members the callers use that the list above did not hold.
+    Invoiced = 24, Authorised = 25, Purchasing = 26
 }

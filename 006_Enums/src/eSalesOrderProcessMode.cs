@@ -12,5 +12,7 @@ public enum eSalesOrderProcessMode
     CreditNote      = 4,
     Quote           = 5,
     Forecast        = 6,
-    Template        = 7
+    Template        = 7,
+    // Members the callers use that the list above did not hold.
+    CANCELLING_EDIT = 8, TAKING_ORDERS_V1 = 9, TAKING_ORDERS_V2 = 10
 }

@@ -19,5 +19,7 @@ public enum eServerQueueReferenceType
 	eSalesOrder = SalesOrder,
 	// Names the callers use for the members above.
 	SalesOrderBulkSlip = SalesOrderBulkPickSlip, StockMovement = StockMovementJob,
-	ConsignmentID = Consignment
+	ConsignmentID = Consignment,
+	// Members the callers use that the list above did not hold.
+	Receipt = 11
 }

@@ -10,7 +10,11 @@ public enum eStorageCalcType
 	StorageUOM				    = 2,
 	Cubic					    = 3,
 	BinClass					= 4,
-	ActualPallets				= 5
+	ActualPallets				= 5,
+	// Names the callers use for the members above.
+	SumBinClassUsage = BinClass, SumCubic = Cubic,
+	// Members the callers use that the list above did not hold.
+	SumProductQty = 6, PalletRentalRate = 7
 }
 
 public enum eStorageCalculationType

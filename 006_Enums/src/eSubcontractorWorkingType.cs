@@ -1,3 +1,5 @@
+namespace LANTAVIA.Enums;
+
 public enum eSubcontractorWorkingType
 {
 	/// <summary>

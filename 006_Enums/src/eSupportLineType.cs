@@ -5,5 +5,7 @@ public enum eSupportLineType
 	/// </summary>
 	ESTIMATE	= 0,
 	QUOTE		= 1,
-	ACTUAL		= 2
+	ACTUAL		= 2,
+	// Members the callers use that the list above did not hold.
+	SlTransactions = 3
 }

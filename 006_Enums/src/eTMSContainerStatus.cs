@@ -6,5 +6,7 @@ public enum eTMSContainerStatus
     Proposed    = 1,
     InTransit   = 2,
     Arrived     = 3,
-    Departed    = 4      
+    Departed    = 4,
+    // Members the callers use that the list above did not hold.
+    UNKNOWN = 0      
 }

@@ -8,5 +8,7 @@ public enum eThaiTaxStatus
 	Normal		= 0,
 	Exempt		= 1,
 	Replaced	= 2,
-	Replacement = 3
+	Replacement = 3,
+	// Members the callers use that the list above did not hold.
+	OK = 4, ReversedInvalid = 5, ReplacedPosted = 6
 }

@@ -7,5 +7,7 @@ public enum eTimeCardAutoMethod
     StandardRate            = 1,
     BatchCompletionTimes    = 2,
     // Names the callers use for the members above.
-    NotSet = Undefined, Standardised = StandardRate
+    NotSet = Undefined, Standardised = StandardRate,
+    // Members the callers use that the list above did not hold.
+    Realistic = 3
 }

@@ -7,5 +7,7 @@ public enum eTraceableWhen
     OutOnly         = 2,
     InAndOut        = 3,
     // Names the callers use for the members above.
-    Both = InAndOut
+    Both = InAndOut,
+    // Members the callers use that the list above did not hold.
+    Sale = 4
 }

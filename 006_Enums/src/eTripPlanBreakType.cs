@@ -8,5 +8,7 @@ public enum eTripPlanBreakType
     NightRest           = 3,
     Destination         = 4,
     StationaryRest      = 5,
-    RestDay             = 6
+    RestDay             = 6,
+    // Members the callers use that the list above did not hold.
+    Authorized_Break = 7
 }

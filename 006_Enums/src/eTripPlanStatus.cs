@@ -10,5 +10,7 @@ public enum eTripPlanStatus
     Finalised       = 4,
     OutOfBalance    = 5,
     // Names the callers use for the members above.
-    New = Proposed
+    New = Proposed,
+    // Members the callers use that the list above did not hold.
+    Approved = 6
 }

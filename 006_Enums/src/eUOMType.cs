@@ -25,5 +25,7 @@ public enum eUOMType
 	VaryingBy = 17,
 	// Names the callers use for the members above.
 	Weight_KG = Kilogram, TONNES = Tonne, M3 = Cubic, Weight = Kilogram, Volume = Cubic,
-	PALLET_SINGLE = Pallet, Each = Count
+	PALLET_SINGLE = Pallet, Each = Count,
+	// Members the callers use that the list above did not hold.
+	CASE_SINGLE = 18, MIXED_Pallet_And_Cases = 19
 }

@@ -7,5 +7,7 @@ public enum e_Creditor_Invoice_Type
 	LocalSubcontractorInvoice = 1,
 	LinehaulSubcontractorInvoice = 2,
     CreditCardInvoice = 4,
-    ServiceInvoice = 5
+    ServiceInvoice = 5,
+	// Members the callers use that the list above did not hold.
+	CREDITOR_INVOICE = 6, Creditor_Tax_Invoice = 7, SubcontractorReference = 8, Manifest = 9
 }

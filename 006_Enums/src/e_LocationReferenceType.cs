@@ -1,3 +1,5 @@
+namespace LANTAVIA.Enums;
+
 public enum e_LocationReferenceType
 {
     /// <summary>
@@ -12,5 +14,7 @@ public enum e_LocationReferenceType
     ContainerPickupPoint        = 7,
     ContainerReturnPoint        = 8,
     // Names the callers use for the members above.
-    Depot = Warehouse_Depot
+    Depot = Warehouse_Depot,
+    // Members the callers use that the list above did not hold.
+    ConsigClass = 9
 }

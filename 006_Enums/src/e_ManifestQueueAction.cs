@@ -1,3 +1,5 @@
+namespace LANTAVIA.Enums;
+
 public enum e_ManifestQueueAction
 {
     /// <summary>
@@ -17,4 +19,13 @@ public enum e_ManifestQueueAction
     ProcessDeconstructTransportPackage  = 13,
 
     UnsavedBarcodes                     = 14,
+    // Names the callers use for the members above.
+    ArrivedAtDestination = ProcessArrivedAtDestination,
+    DeconstructTransportPackage = ProcessDeconstructTransportPackage,
+    // Members the callers use that the list above did not hold.
+    OffloadConsFromManifest = 15, RejectConsFromManifest = 16, ReturnConsForInvestigation = 17,
+    AddConsToManifest = 18, ScannedIntoWarehouse = 19, AcceptConsAfterTransfer = 20,
+    DeliveredToConsignee = 21, ReturnToSender = 22, DeconstructForTransit = 23,
+    AddTransportPackageToManifest = 24, ScanIntoDepotComplete = 25, IntransitToDestination = 26,
+    ScanOn = 27
 }

@@ -12,5 +12,9 @@ public enum e_ManifestStatus
     // Names the callers use for the members above.
     ManifestInTransit = InTransit, ManifestCompleted = Completed, ManifestCancelled = Cancelled,
     ManifestPlanned = Proposed, AtDestination = Arrived, NEW_MANIFEST = Proposed,
-    Created = Proposed, Closed = Completed
+    Created = Proposed, Closed = Completed,
+    // Members the callers use that the list above did not hold.
+    Loaded = 5, Open = 6, Unclosed = 7, LoadPlan = 8, LIVE = 9, Outbound = 10,
+    // Members the callers use that the list above did not hold.
+    Active = 11, Removed = 12
 }

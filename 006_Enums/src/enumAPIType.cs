@@ -14,5 +14,7 @@ public enum enumAPIType
     Northline                       = 9,
     TNT                             = 10,
     // Names the callers use for the members above.
-    ConnectSourceAssetData = ConnectSource_AssetData
+    ConnectSourceAssetData = ConnectSource_AssetData,
+    // Members the callers use that the list above did not hold.
+    ConnectSource = 11
 }

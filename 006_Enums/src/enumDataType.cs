@@ -10,5 +10,7 @@ public enum enumDataType
     eDate = Date,
     // Names the callers use for the members above.
     Numeric = Number, eNumeric = Number, Currency = Number, StringEn = String, Text = String,
-    eText = String, DateEn = Date, MultiRowDateField = Date
+    eText = String, DateEn = Date, MultiRowDateField = Date,
+    // Members the callers use that the list above did not hold.
+    Undefined = 0, UnSet = 4
 }

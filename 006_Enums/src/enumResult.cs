@@ -15,5 +15,7 @@ public enum enumResult
     DetailsSentBySMS        = 11,
     Unreachable             = 99,
     // Names the callers use for the members above.
-    Email_Sent = DetailsSentByEmail
+    Email_Sent = DetailsSentByEmail,
+    // Members the callers use that the list above did not hold.
+    Complete = 100, Pending = 101, Invalid = 102
 }

@@ -1016,7 +1016,7 @@ Public Class SecurityClass
                             bUpdateOld = True
                         Else
                             'covert old to new
-                            sArray = sPassword.Split(Chr(253), StringSplitOptions.None)
+                            sArray = sPassword.Split({Chr(253)}, StringSplitOptions.None)
                             'should have username at start
                             If sArray.Length = 2 Then
                                 sPassword = sUsername.ToLower & "ý" & sArray(1)

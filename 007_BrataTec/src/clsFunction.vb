@@ -488,7 +488,7 @@ Public Class clsFunction
     Public Function GetDetails(ByRef lID As Long, ByRef sCode As String, ByRef sDescription As String, ByVal sSearch1 As String, ByVal sSearch2 As String, ByVal eSearch As AdvancedTextBox.eSearchField, ByVal chlHandler As CentralHandlerLibrary.Handler) As Boolean Implements AdvancedTextBox.iGetDetails.GetDetails
         Try
 
-            Return clsCommonFunctions.GetDetail(lID, sCode, sDescription, eSearch, "Function", "Code", "Description", False, "", chlHandler, "")
+            Return DBStructure.clsCommonFunctions.GetDetail(lID, sCode, sDescription, eSearch, "Function", "Code", "Description", False, "", chlHandler, "")
 
         Catch ex As Exception
             chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)

@@ -1,11 +1,11 @@
 Public Class clsFunctionGroup
-    Inherits AdvancedTextBox.iGetDetails
+    Implements AdvancedTextBox.iGetDetails
 
     ''' <summary>
     ''' Get details of Function Group table from selected criteria.
     ''' </summary>
     ''' <returns>True if a single function group was found</returns>
-    Public Overloads Function GetDetails(ByRef lID As Long, ByRef sCode As String, ByRef sDescription As String, ByVal sSearch1 As String, ByVal sSearch2 As String, ByVal eSearch As AdvancedTextBox.eSearchField, ByVal chlHandler As CentralHandlerLibrary.Handler) As Boolean
+    Public Overloads Function GetDetails(ByRef lID As Long, ByRef sCode As String, ByRef sDescription As String, ByVal sSearch1 As String, ByVal sSearch2 As String, ByVal eSearch As AdvancedTextBox.eSearchField, ByVal chlHandler As CentralHandlerLibrary.Handler) As Boolean Implements AdvancedTextBox.iGetDetails.GetDetails
 
 
         Try
@@ -58,15 +58,15 @@ Public Class clsFunctionGroup
 
             Select Case chlHandler.DatabaseObject.DatasetIsEmpty(dsList)
 
-                Case DB.eDB_DataSetState.eError
+                Case LANTAVIA.Enums.TrueFalseErrorType.Error
                     'Error has occured in the database layer. Not a reliable response.
                     chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, chlHandler.DatabaseObject.GetErrorException, MsgBoxStyle.Critical)
                     Return False
 
-                Case DB.eDB_DataSetState.eEmpty
+                Case LANTAVIA.Enums.TrueFalseErrorType.True
                     Return False
 
-                Case DB.eDB_DataSetState.eData
+                Case LANTAVIA.Enums.TrueFalseErrorType.False
                     'User has technically found a single record that contains the value
 
                     If dsList.Tables(0).Rows.Count > 1 Then

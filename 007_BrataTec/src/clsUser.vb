@@ -752,7 +752,7 @@ Public Class clsUser
                         strMain &= " AND "
                     End If
 
-                    strMain &= " U.Active = " & CInt(TrueFalseType.Tfet_True) & " " & vbNewLine
+                    strMain &= " U.Active = " & CInt(TrueFalseErrorType.Tfet_True) & " " & vbNewLine
 
 
                 End If

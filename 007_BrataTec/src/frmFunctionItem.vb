@@ -1,7 +1,7 @@
 Imports DevExpress.XtraEditors
 Imports LANTAVIA.Entities
 Imports LANTAVIA.Enums
-Imports BrataTec.DBStructure
+Imports DBStructure
 Imports BrataTec.Mod_Common
 Partial Public Class frmFunctionItem
     Private _eMode As enumFormOpeningMode

@@ -66,7 +66,7 @@ Partial Public Class frmUser
         Try
 
             'Instantiate Lock Type
-            _lLockTypeID = gtypConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", SearchParam_Types.enumParamId, 228, SearchParam_SortByTypes.enumNone)
+            _lLockTypeID = gtypConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", SearchParam_Types.NumField1, 228, SearchParam_SortByTypes.ID)
 
 
             'Initialise Textboxes
@@ -147,7 +147,7 @@ Partial Public Class frmUser
             _iTopHiddenFields = lblAuthorisationLevel.Top
 
             'Show Authorisation level if required
-            If Val(_typDefaultValueVar.GetValue("SHOW_AUTHORISATION_LEVELS", EnumReturnValue.modTable)) = Val(clsYesNoVar.GetValue(gtypConnection, YesNoType.enumYes, ReturnTypes.modReturnID)) Then
+            If Val(_typDefaultValueVar.GetValue("SHOW_AUTHORISATION_LEVELS", EnumReturnValue.modTable)) = Val(clsYesNoVar.GetValue(gtypConnection, YesNoType.enumYes, ReturnTypes.ID)) Then
                 lblAuthorisationLevel.Visible = True
                 txtAuthorisationLevel.Visible = True
                 btnBrowseAuthorisationLevel.Visible = True
@@ -162,7 +162,7 @@ Partial Public Class frmUser
             End If
 
             'Show Security Level if required
-            If Val(_typDefaultValueVar.GetValue("SHOW_SECURITY_LEVEL", EnumReturnValue.modTable)) = Val(clsYesNoVar.GetValue(gtypConnection, YesNoType.enumYes, ReturnTypes.modReturnID)) Then
+            If Val(_typDefaultValueVar.GetValue("SHOW_SECURITY_LEVEL", EnumReturnValue.modTable)) = Val(clsYesNoVar.GetValue(gtypConnection, YesNoType.enumYes, ReturnTypes.ID)) Then
                 lblSecurityLevel.Visible = True
                 txtSecurityLevel.Visible = True
                 btnBrowseSecurityLevel.Visible = True
@@ -267,7 +267,7 @@ Partial Public Class frmUser
             Next
 
             'Show Language field if required
-            If Val(_typDefaultValueVar.GetValue("SHOW_DEFAULT_LANGUAGE", EnumReturnValue.modTable)) = Val(clsYesNoVar.GetValue(gtypConnection, YesNoType.enumYes, ReturnTypes.modReturnID)) Then
+            If Val(_typDefaultValueVar.GetValue("SHOW_DEFAULT_LANGUAGE", EnumReturnValue.modTable)) = Val(clsYesNoVar.GetValue(gtypConnection, YesNoType.enumYes, ReturnTypes.ID)) Then
                 lblDefaultLanguage.Visible = True
                 cmbLanguage.Visible = True
                 ' Language takes the next free row and does not advance _iTopHiddenFields, so it
@@ -447,7 +447,7 @@ Partial Public Class frmUser
                     If _eMode = enumFormOpeningMode.modEdit Then
                         'Check to see if record is locked
                         Select Case clsRecordLock.CheckLock(_lLockTypeID, _typUser.ID, False, gtypConnection, strMessage, "", 0)
-                            Case RecordLockCheck.UnLocked
+                            Case TrueFalseErrorType.False
                                 ' Once the lock is held, browse and lookup are turned off. The
                                 ' locked user then stays on screen until Clear or closing releases
                                 ' the lock.
@@ -459,13 +459,13 @@ Partial Public Class frmUser
                                     _typUser = New cls_User
                                     Exit Sub
                                 End If
-                            Case RecordLockCheck.Locked
+                            Case TrueFalseErrorType.True
                                 gchlHandler.MLMsg_Handler("stdRecordLocked", Microsoft.VisualBasic.MsgBoxStyle.Exclamation, _typUser.Username)
                                 _typUser = New cls_User
                                 ' The form goes read-only so the locked record cannot be edited
                                 ' here.
                                 ChangeReadonly(True)
-                            Case RecordLockCheck.No_Lock_Record
+                            Case TrueFalseErrorType.Error
                                 clsRecordLock.LockRecord(_lLockTypeID, _typUser.ID, gtypConnection, _typUser.Username)
                                 _typUser = New cls_User
                                 Exit Sub

@@ -175,7 +175,7 @@ Partial Public Class frmUser
 				End If
 			End If
 
-			If _typUser.Username <> _typUser._OrigUsername And txtPassword.Text = "" Then
+			If txtUsername.Text.Trim <> _typUser._OrigUsername And txtPassword.Text = "" Then
 				'The Username has changed but no Password has been entered - need to prompt user
 				gchlHandler.MLMsg_Handler("frmUser_10", MsgBoxStyle.Exclamation)
 				txtPassword.Focus()
@@ -260,7 +260,7 @@ Partial Public Class frmUser
 				.RestrictWarehouses = clsCommonFunctions.BooleanToYesNo(chkRestrictWarehouses.Checked, gtypConnection)
 				._IsSuperUser = chkSuperUser.Checked
 
-				If Val(_typDefaultValueVar.GetValue("SHOW_DEFAULT_LANGUAGE", EnumReturnValue.ReturnValue)) = Val(clsYesNoVar.GetValue(gtypConnection, YesNoType.Yes, ReturnTypes.GetReturnValue)) Then
+				If Val(_typDefaultValueVar.GetValue("SHOW_DEFAULT_LANGUAGE", EnumReturnValue.ReturnValue)) = Val(clsYesNoVar.GetValue(gtypConnection, YesNoType.Yes, ReturnTypes.ID)) Then
 					' sysInfo.Languages is 1-based, so combo index 0 maps to Languages(1).
 					.DefaultLanguageID = sysInfo.Languages(cmbLanguage.SelectedIndex + 1).ID
 				Else

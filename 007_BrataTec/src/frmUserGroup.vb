@@ -96,7 +96,7 @@ Public Class frmUserGroup
             ' controls. It is cleared after the Try block, so it is reset even when loading fails.
             _bIsLoading = True
             ' Set up record lock type
-            _lLockTypeID = CLng(gtypConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", SearchParam_Types.Lookup, enumParameter.enumUSER, SearchParam_SortByTypes.SortById))
+            _lLockTypeID = CLng(gtypConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", SearchParam_Types.NumField1, eRecordLockType.Security_UserGroup, SearchParam_SortByTypes.ID))
 
 
             ' Initialise Textboxes first 

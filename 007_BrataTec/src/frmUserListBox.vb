@@ -207,7 +207,7 @@ Public Class frmUserListBox
                 dgListing.SQL_Statement = sSQL
             End If
             If chkActive.Checked = True Then
-                sWhere = " Active = " & enumYesNo.enumYes
+                sWhere = " Active = " & LANTAVIA.Enums.YesNoType.enumYes
             End If
             ' The order is always Active, then the appended fragment, then RestrictWarehouses.
             If _sAppendToWhereClause <> "" Then
@@ -220,7 +220,7 @@ Public Class frmUserListBox
                 If sWhere <> "" Then
                     sWhere &= " AND "
                 End If
-                sWhere &= " RestrictWarehouses = " & enumYesNo.enumYes
+                sWhere &= " RestrictWarehouses = " & LANTAVIA.Enums.YesNoType.enumYes
             End If
         Catch ex As Exception
             gchlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)

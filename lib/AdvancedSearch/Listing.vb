@@ -30,7 +30,8 @@ Public Class Listing
 
     Public Property QueryObject As iQueryGeneration
     Public Property CentralHandler As CentralHandlerLibrary.IHandler
-    Public Property PrintObject As clsPrintingClass
+    ''' <summary>Prints the listing's grid from the Report button (a clsPrintingClass, or the screen's own print object).</summary>
+    Public Property PrintObject As LANTAVIA.Interfaces.iPrintInterface
     ''' <summary>The ID (first column) of the row picked.</summary>
     Public Property ID As Long
     ''' <summary>The code (second column) of the row picked.</summary>
@@ -119,6 +120,11 @@ Public Class Listing
         End Try
     End Sub
 
+    ''' <summary>Lists the rows again after a criterion that the QueryObject's condition reads has changed.</summary>
+    Public Overridable Sub CriteriaChanged()
+        ListData()
+    End Sub
+
     ''' <summary>Takes the current row's ID and code and closes the form with OK.</summary>
     Public Overridable Sub SelectRow()
         Try
@@ -184,7 +190,7 @@ Public Class Listing
 
     Private Sub btnReport_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnReport.Click
         Try
-            If PrintObject IsNot Nothing Then PrintObject.PrintGrid(dgListing, Me.Text)
+            If PrintObject IsNot Nothing Then PrintObject.Print(Me, dgListing, LANTAVIA.Enums.enumPaperLayoutType.PORTRAIT, TryCast(CentralHandler, CentralHandlerLibrary.Handler), Me.Text, Nothing)
         Catch ex As Exception
             ReportError(ex)
         End Try

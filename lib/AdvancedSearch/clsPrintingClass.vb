@@ -2,6 +2,7 @@ Imports System.Drawing.Printing
 
 ''' <summary>Prints the rows of a listing's grid as a plain table, one line a row.</summary>
 Public Class clsPrintingClass
+    Implements LANTAVIA.Interfaces.iPrintInterface
 
     Private _dtvRows As DataView
     Private _lstFields As List(Of String)
@@ -9,8 +10,16 @@ Public Class clsPrintingClass
     Private _sTitle As String
     Private _iNextRow As Integer
 
+    ''' <summary>Prints the grid ctlGrid (an XtraDBGrid) of frmParent under sTitle (the form's caption when empty) on paper of ePaperLayout.</summary>
+    Public Sub Print(ByVal frmParent As Form, ByVal ctlGrid As Control, ByVal ePaperLayout As LANTAVIA.Enums.enumPaperLayoutType, ByVal chlHandler As CentralHandlerLibrary.Handler, ByVal sTitle As String, ByVal oOptions As Object) Implements LANTAVIA.Interfaces.iPrintInterface.Print
+        Dim grdGrid As LANTAVIAGrid.XtraDBGrid = TryCast(ctlGrid, LANTAVIAGrid.XtraDBGrid)
+        If grdGrid Is Nothing Then Exit Sub
+        If If(sTitle, "") = "" AndAlso frmParent IsNot Nothing Then sTitle = frmParent.Text
+        PrintGrid(grdGrid, sTitle, ePaperLayout = LANTAVIA.Enums.enumPaperLayoutType.LANDSCAPE)
+    End Sub
+
     ''' <summary>Asks for a printer and prints the grid's visible columns under sTitle.</summary>
-    Public Sub PrintGrid(ByVal grdGrid As LANTAVIAGrid.XtraDBGrid, ByVal sTitle As String)
+    Private Sub PrintGrid(ByVal grdGrid As LANTAVIAGrid.XtraDBGrid, ByVal sTitle As String, ByVal bLandscape As Boolean)
         _dtvRows = TryCast(grdGrid.DataSource, DataView)
         If _dtvRows Is Nothing Then Exit Sub
         _sTitle = sTitle
@@ -33,6 +42,7 @@ Public Class clsPrintingClass
 
         Using pdcDocument As New PrintDocument
             pdcDocument.DocumentName = sTitle
+            pdcDocument.DefaultPageSettings.Landscape = bLandscape
             AddHandler pdcDocument.PrintPage, AddressOf PrintPage
             Using dlgPrint As New PrintDialog
                 dlgPrint.Document = pdcDocument

@@ -4,12 +4,13 @@
 ''' and description. ID_Changed is raised whenever the ID changes.
 ''' </summary>
 Public Class AdvancedTextBox
-    Inherits TextBox
+    Inherits BaseTextBox
 
     Public Event ID_Changed(ByVal sender As Object, ByVal e As EventArgs)
 
     Private ReadOnly _typLookup As New clsAdvancedTextBox
     Private _sLookedUpText As String = ""
+    Private WithEvents _btnBrowse As Button
 
     Public Property CentralHandler As CentralHandlerLibrary.IHandler
         Get
@@ -118,6 +119,16 @@ Public Class AdvancedTextBox
         End Set
     End Property
 
+    ''' <summary>The button that browses for this box (Nothing when it has none); its clicks open the listing.</summary>
+    Public Property BrowseButton As Button
+        Get
+            Return _btnBrowse
+        End Get
+        Set(ByVal Value As Button)
+            _btnBrowse = Value
+        End Set
+    End Property
+
     ''' <summary>Looks the typed text up; when it matches no single record (or bAlwaysBrowse) the user browses.</summary>
     Public Sub LookupCode(ByVal bAlwaysBrowse As Boolean)
         Dim lOldID As Long = _typLookup.ID
@@ -136,7 +147,7 @@ Public Class AdvancedTextBox
     End Sub
 
     ''' <summary>Loads the record of lID (0: of the ID the box holds) and shows it.</summary>
-    Public Sub PopulateDetails(ByVal lID As Long)
+    Public Sub PopulateDetails(Optional ByVal lID As Long = 0)
         Dim lOldID As Long = _typLookup.ID
         If lID = 0 Then lID = _typLookup.ID
         If lID = 0 OrElse Not _typLookup.Find(lID, "", "", eSearchField.ID) Then _typLookup.Clear()
@@ -148,6 +159,10 @@ Public Class AdvancedTextBox
     Private Sub ShowRecord()
         Me.Text = _typLookup.Code
         _sLookedUpText = Me.Text
+    End Sub
+
+    Private Sub btnBrowse_Click(ByVal sender As Object, ByVal e As EventArgs) Handles _btnBrowse.Click
+        LookupCode(True)
     End Sub
 
     Protected Overrides Sub OnValidated(ByVal e As EventArgs)

@@ -7,6 +7,9 @@ Imports System.Globalization
 ''' </summary>
 Public Class CommonFunctions
 
+    ''' <summary>The culture in which numbers are read and written (the user's language's).</summary>
+    Public Property CurrentCulture As CultureInfo = CultureInfo.CurrentCulture
+
 #Region " Values "
     ''' <summary>
     ''' The text after sKey in the first element that starts with it (ignoring case and leading
@@ -31,7 +34,7 @@ Public Class CommonFunctions
     ''' </summary>
     Public Function GetValue(ByVal sValue As String, ByVal iDecimals As Integer) As Decimal
         Dim decValue As Decimal = 0
-        If Not Decimal.TryParse(If(sValue, "").Trim, NumberStyles.Any, CultureInfo.CurrentCulture, decValue) Then
+        If Not Decimal.TryParse(If(sValue, "").Trim, NumberStyles.Any, CurrentCulture, decValue) Then
             If Not Decimal.TryParse(If(sValue, "").Trim, NumberStyles.Any, CultureInfo.InvariantCulture, decValue) Then decValue = 0
         End If
         If iDecimals >= 0 Then decValue = RoundNumber(decValue, iDecimals)
@@ -50,9 +53,9 @@ Public Class CommonFunctions
     Private Function FormatSteps(ByVal decValue As Decimal, ByVal iSteps() As Integer) As String
         Dim decRounded As Decimal = RoundNumber(decValue, iSteps(iSteps.Length - 1))
         For Each iDecimals As Integer In iSteps
-            If RoundNumber(decRounded, iDecimals) = decRounded Then Return decRounded.ToString("N" & iDecimals)
+            If RoundNumber(decRounded, iDecimals) = decRounded Then Return decRounded.ToString("N" & iDecimals, CurrentCulture)
         Next
-        Return decRounded.ToString("N" & iSteps(iSteps.Length - 1))
+        Return decRounded.ToString("N" & iSteps(iSteps.Length - 1), CurrentCulture)
     End Function
 
     Public Function FormatCurrency(ByVal decValue As Decimal, ByVal iMinDecimals As Integer, ByVal iMaxDecimals As Integer) As String
@@ -181,6 +184,12 @@ Public Class CommonFunctions
     Public Sub SetGridCol(ByVal objColumn As Object, ByVal sMappingName As String, ByVal sHeaderText As String, ByVal iWidth As Integer, ByVal objGrid As Object,
                           ByVal eAlignment As HorizontalAlignment, Optional ByVal sNullText As String = "", Optional ByVal iStyle As Integer = 1)
         SetGridCol(objColumn, sMappingName, sHeaderText, iWidth, eAlignment, sNullText, iStyle)
+    End Sub
+
+    ''' <summary>As above, with the alignment named by LANTAVIA.Enums (same values).</summary>
+    Public Sub SetGridCol(ByVal objColumn As Object, ByVal sMappingName As String, ByVal sHeaderText As String, ByVal iWidth As Integer,
+                          ByVal eAlignment As LANTAVIA.Enums.HorizontalAlignment, Optional ByVal sNullText As String = "", Optional ByVal iStyle As Integer = 1)
+        SetGridCol(objColumn, sMappingName, sHeaderText, iWidth, CType(CInt(eAlignment), HorizontalAlignment), sNullText, iStyle)
     End Sub
 
     ''' <summary>

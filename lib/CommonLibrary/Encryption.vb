@@ -14,6 +14,7 @@ Public Class Encryption
 
     Private ReadOnly _bytKey() As Byte
     Private ReadOnly _bytIV() As Byte
+    Private _sErrorMessage As String = ""
 
     Public Sub New(ByVal sKeyName As String)
         Using drvBytes As New Rfc2898DeriveBytes(SECRET & sKeyName, Encoding.UTF8.GetBytes("CommonLibrary.Salt"), 1000)
@@ -33,6 +34,7 @@ Public Class Encryption
             End Using
             Return True
         Catch ex As Exception
+            _sErrorMessage = ex.Message
             Return False
         End Try
     End Function
@@ -51,6 +53,7 @@ Public Class Encryption
             End Using
             Return True
         Catch ex As Exception
+            _sErrorMessage = ex.Message
             Return False
         End Try
     End Function
@@ -67,8 +70,14 @@ Public Class Encryption
             End Using
             Return True
         Catch ex As Exception
+            _sErrorMessage = ex.Message
             Return False
         End Try
+    End Function
+
+    ''' <summary>Why the last Encrypt, Decrypt or HashText that returned False failed.</summary>
+    Public Function GetErrorMessage() As String
+        Return _sErrorMessage
     End Function
 
     ''' <summary>

@@ -152,7 +152,11 @@ Public MustInherit Class clsDBConnector
 #End Region
 
 #Region " Queries "
-    Private Function CreateCommand(ByVal sSQL As String, ByVal htParameters As Hashtable) As DbCommand
+    ''' <summary>
+    ''' A command for sSQL in the open transaction, if any, with the entries of htParameters as its
+    ''' parameters, typed eDbType / eSqlDbType (SQL Server) when given.
+    ''' </summary>
+    Private Function CreateCommand(ByVal sSQL As String, ByVal htParameters As Hashtable, Optional ByVal eDbType As DbType? = Nothing, Optional ByVal eSqlDbType As SqlDbType? = Nothing) As DbCommand
         If _conConnection Is Nothing OrElse _conConnection.State <> ConnectionState.Open Then
             Throw New InvalidOperationException("The database connection is not open.")
         End If
@@ -166,6 +170,8 @@ Public MustInherit Class clsDBConnector
                 prmParameter.ParameterName = CStr(dicEntry.Key)
                 If Not prmParameter.ParameterName.StartsWith("@") Then prmParameter.ParameterName = "@" & prmParameter.ParameterName
                 prmParameter.Value = If(dicEntry.Value, DBNull.Value)
+                If eDbType.HasValue Then prmParameter.DbType = eDbType.Value
+                If eSqlDbType.HasValue AndAlso TypeOf prmParameter Is SqlClient.SqlParameter Then DirectCast(prmParameter, SqlClient.SqlParameter).SqlDbType = eSqlDbType.Value
                 cmdCommand.Parameters.Add(prmParameter)
             Next
         End If
@@ -213,10 +219,10 @@ Public MustInherit Class clsDBConnector
         Return TrueFalseErrorType._False
     End Function
 
-    Private Function Execute(ByVal sSQL As String, ByVal htParameters As Hashtable) As Boolean
+    Private Function Execute(ByVal sSQL As String, ByVal htParameters As Hashtable, Optional ByVal eDbType As DbType? = Nothing, Optional ByVal eSqlDbType As SqlDbType? = Nothing) As Boolean
         SyncLock _objLock
             Try
-                Using cmdCommand As DbCommand = CreateCommand(sSQL, htParameters)
+                Using cmdCommand As DbCommand = CreateCommand(sSQL, htParameters, eDbType, eSqlDbType)
                     cmdCommand.ExecuteNonQuery()
                 End Using
                 Return True
@@ -259,9 +265,12 @@ Public MustInherit Class clsDBConnector
         End SyncLock
     End Function
 
-    ''' <summary>Runs sSQL inside the transaction opened by BeginTransaction.</summary>
-    Public Function ExecTransaction(ByVal sSQL As String, Optional ByVal htParameters As Hashtable = Nothing) As Boolean Implements IDatabaseInterface.ExecTransaction
-        Return Execute(sSQL, htParameters)
+    ''' <summary>
+    ''' Runs sSQL inside the transaction opened by BeginTransaction; the parameters of htParameters
+    ''' are typed eDbType / eSqlDbType when given.
+    ''' </summary>
+    Public Function ExecTransaction(ByVal sSQL As String, Optional ByVal htParameters As Hashtable = Nothing, Optional ByVal eDbType As DbType? = Nothing, Optional ByVal eSqlDbType As SqlDbType? = Nothing) As Boolean Implements IDatabaseInterface.ExecTransaction
+        Return Execute(sSQL, htParameters, eDbType, eSqlDbType)
     End Function
 
     Public Function CommitTransaction() As Boolean Implements IDatabaseInterface.CommitTransaction

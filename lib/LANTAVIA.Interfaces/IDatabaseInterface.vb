@@ -27,7 +27,7 @@ Public Interface IDatabaseInterface
     Function DatasetIsEmpty(ByVal dtsDataset As DataSet) As LANTAVIA.Enums.TrueFalseErrorType
 
     Function BeginTransaction() As Boolean
-    Function ExecTransaction(ByVal sSQL As String, Optional ByVal htParameters As Hashtable = Nothing) As Boolean
+    Function ExecTransaction(ByVal sSQL As String, Optional ByVal htParameters As Hashtable = Nothing, Optional ByVal eDbType As DbType? = Nothing, Optional ByVal eSqlDbType As SqlDbType? = Nothing) As Boolean
     Function CommitTransaction() As Boolean
     Function RollbackTransaction() As Boolean
     ReadOnly Property IsInTransaction As Boolean

@@ -55,7 +55,11 @@ Public Interface ISendSMS
 End Interface
 
 ''' <summary>
-''' An object that prints a listing (set where a screen offers printing).
+''' An object that prints a listing (set where a screen offers printing): the grid of form
+''' frmParent on paper of the given layout, under sTitle (the form's caption when empty), with
+''' the printing options oOptions (Nothing for the defaults).
 ''' </summary>
 Public Interface iPrintInterface
+    Sub Print(ByVal frmParent As System.Windows.Forms.Form, ByVal ctlGrid As System.Windows.Forms.Control, ByVal ePaperLayout As enumPaperLayoutType,
+              ByVal chlHandler As CentralHandlerLibrary.Handler, ByVal sTitle As String, ByVal oOptions As Object)
 End Interface

@@ -73,6 +73,43 @@ Public Interface ILegendInfo
     End Enum
 End Interface
 
+''' <summary>One line of a grid's colour legend: the colour, what it means, and the value it marks ("" when none).</summary>
+Public Class LegendItem
+    Public ReadOnly Property Colour As Color
+    Public ReadOnly Property Description As String
+    Public ReadOnly Property Value As String
+
+    Public Sub New(ByVal clrColour As Color, ByVal sDescription As String, ByVal sValue As String)
+        Colour = clrColour
+        Description = If(sDescription, "")
+        Value = If(sValue, "")
+    End Sub
+End Class
+
 ''' <summary>Declared by the price level screen beside its grids; it holds no settings of its own.</summary>
 Public Class clsStringGrid
+End Class
+
+''' <summary>Set-up shared by the grid views of the screens.</summary>
+Public Class clsGridInitialisation
+
+    ''' <summary>
+    ''' The view's columns follow their contents: fitted now and again whenever its rows are bound
+    ''' anew. A view whose DontAutoResizeGridConfig is set keeps the widths of its configuration.
+    ''' </summary>
+    Public Shared Sub SetAutoResize(ByVal gdvView As DevExpress.XtraGrid.Views.Grid.GridView)
+        If gdvView Is Nothing Then Exit Sub
+        Dim xgvView As XtraDBGridView = TryCast(gdvView, XtraDBGridView)
+        If xgvView IsNot Nothing AndAlso xgvView.DontAutoResizeGridConfig Then Exit Sub
+        gdvView.OptionsView.ColumnAutoWidth = False
+        gdvView.BestFitColumns()
+        RemoveHandler gdvView.DataSourceChanged, AddressOf View_DataSourceChanged
+        AddHandler gdvView.DataSourceChanged, AddressOf View_DataSourceChanged
+    End Sub
+
+    Private Shared Sub View_DataSourceChanged(ByVal sender As Object, ByVal e As EventArgs)
+        Dim gdvView As DevExpress.XtraGrid.Views.Grid.GridView = TryCast(sender, DevExpress.XtraGrid.Views.Grid.GridView)
+        If gdvView IsNot Nothing Then gdvView.BestFitColumns()
+    End Sub
+
 End Class

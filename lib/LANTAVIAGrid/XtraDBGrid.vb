@@ -332,13 +332,27 @@ Public Class XtraDBGrid
         ApplyColumns()
     End Sub
 
-    ''' <summary>Row colours: ColourCache maps a value of ColourField to the colour of its rows.</summary>
-    Public Sub SetColourValues(ByVal sColourField As String, ByVal dicColours As Dictionary(Of String, Color))
-        ColourField = sColourField
-        ColourCache = If(dicColours, New Dictionary(Of String, Color))
-        ColourRows = True
-        If View IsNot Nothing Then View.RefreshData()
+    ''' <summary>
+    ''' Rows whose ColourField holds sValue are drawn in sColour (a colour name or "RGB(r,g,b)");
+    ''' ColourCache keeps the colour of each value.
+    ''' </summary>
+    Public Sub SetColourValues(ByVal sValue As String, ByVal sColour As String)
+        If ColourCache Is Nothing Then ColourCache = New Dictionary(Of String, Color)
+        ColourCache(If(sValue, "")) = ColourOf(sColour)
+        If View IsNot Nothing AndAlso MyBase.DataSource IsNot Nothing Then View.RefreshData()
     End Sub
+
+    ''' <summary>The colour named by sColour: "RGB(r,g,b)" or a known colour name (empty when neither).</summary>
+    Private Shared Function ColourOf(ByVal sColour As String) As Color
+        sColour = If(sColour, "").Trim
+        If sColour.StartsWith("RGB(", StringComparison.OrdinalIgnoreCase) Then
+            Dim sParts() As String = sColour.Substring(4).TrimEnd(")"c).Split(","c)
+            If sParts.Length = 3 Then Return Color.FromArgb(CInt(Val(sParts(0))), CInt(Val(sParts(1))), CInt(Val(sParts(2))))
+            Return Color.Empty
+        End If
+        Dim clrNamed As Color = Color.FromName(sColour)
+        Return If(clrNamed.IsKnownColor, clrNamed, Color.Empty)
+    End Function
 
     ''' <summary>
     ''' Adds an item to the grid's context menu that calls hndClick. The item is only enabled when

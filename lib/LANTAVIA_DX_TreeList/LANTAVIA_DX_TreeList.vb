@@ -157,6 +157,16 @@ Public Class cls_MachineProfile_UISettings
     Public Property TreeLevelWidth As Integer
 End Class
 
+''' <summary>The menu tree of the program; IconIndex names its state images in frmImageLibrary.imgcol.</summary>
+Public Class LANTAVIA_DX_Menu
+    Public Enum IconIndex
+        ''' <summary>A function group (also used for user groups).</summary>
+        FunctionGroup = 26
+        ''' <summary>A member of a group: a user.</summary>
+        Member = 27
+    End Enum
+End Class
+
 ''' <summary>The shared images of the tree lists (state images by index).</summary>
 Public Class frmImageLibrary
     Inherits Form

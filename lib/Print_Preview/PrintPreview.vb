@@ -29,7 +29,7 @@ Public Class PrintPreview
 
 #Region "Preview"
 
-    Public Sub PrintPreview(ByVal sPages() As String, ByVal oParent As Object, ByVal dicImages As IDictionary, ByVal typOptions As PrintingOptions)
+    Public Sub PrintPreview(ByVal sPages() As String, ByVal oParent As Object, ByVal dicImages As IDictionary, Optional ByVal typOptions As PrintingOptions = Nothing)
         Try
             If _bSilent OrElse sPages Is Nothing OrElse sPages.Length = 0 Then Exit Sub
             If EditingMode Then sPages = EditPages(sPages, TryCast(oParent, IWin32Window))

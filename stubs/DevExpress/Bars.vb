@@ -17,10 +17,6 @@ Namespace DevExpress.XtraBars
         End Sub
     End Class
 
-    Public Class BarButtonItem
-        Inherits BarItem
-    End Class
-
     Public Enum BarItemVisibility
         Always = 0
         Never = 1

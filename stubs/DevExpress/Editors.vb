@@ -681,14 +681,6 @@ Namespace DevExpress.XtraEditors
         End Sub
     End Class
 
-    Public Class ImageComboBoxEdit
-        Inherits ComboBoxEdit
-    End Class
-
-    Public Class MRUEdit
-        Inherits ComboBoxEdit
-    End Class
-
     ''' <summary>A date editor: typed or picked from a calendar; EditValue is a Date or Nothing.</summary>
     Public Class DateEdit
         Inherits PopupBaseEdit
@@ -790,6 +782,7 @@ Namespace DevExpress.XtraEditors
             Properties.Buttons.Clear()
             Properties.Buttons.Add(New EditorButton(ButtonPredefines.SpinUp))
             Properties.Buttons.Add(New EditorButton(ButtonPredefines.SpinDown))
+            Properties.Buttons.DefaultsOnly = True
         End Sub
 
         Protected Overrides Function CreateRepositoryItem() As RepositoryItem
@@ -850,6 +843,7 @@ Namespace DevExpress.XtraEditors
 
         Protected Overrides Sub OnEditorButtonClick(btn As EditorButton)
             If Properties.ReadOnly Then Exit Sub
+            If Not {ButtonPredefines.SpinDown, ButtonPredefines.Down, ButtonPredefines.SpinUp, ButtonPredefines.Up}.Contains(btn.Kind) Then Exit Sub
             Dim iSign = If(btn.Kind = ButtonPredefines.SpinDown OrElse btn.Kind = ButtonPredefines.Down, -1, 1)
             Dim bHour = SelectionStart <= Math.Max(0, Text.IndexOf(":"c))
             Time = If(bHour, Time.AddHours(iSign), Time.AddMinutes(iSign))
@@ -862,31 +856,6 @@ Namespace DevExpress.XtraEditors
             End If
             MyBase.OnKeyDown(e)
         End Sub
-    End Class
-
-    Public Class SpinEdit
-        Inherits BaseSpinEdit
-        Protected Overrides Function CreateRepositoryItem() As RepositoryItem
-            Return New RepositoryItemSpinEdit
-        End Function
-        Public Shadows ReadOnly Property Properties As RepositoryItemSpinEdit
-            Get
-                Return CType(PropertiesBase, RepositoryItemSpinEdit)
-            End Get
-        End Property
-        Public Property Value As Decimal
-            Get
-                Return If(IsNumeric(EditValue), CDec(EditValue), 0D)
-            End Get
-            Set(value As Decimal)
-                EditValue = value
-            End Set
-        End Property
-        Protected Overrides Function ParseEditText(sText As String) As Object
-            Dim d As Decimal
-            If Decimal.TryParse(sText, d) Then Return d
-            Return If(sText.Trim() = "", CObj(0D), EditValue)
-        End Function
     End Class
 
     ''' <summary>A drop-down list over a data source: EditValue is the ValueMember, the text is the DisplayMember.</summary>
@@ -1092,10 +1061,6 @@ Namespace DevExpress.XtraEditors
         End Sub
     End Class
 
-    Public Class MemoExEdit
-        Inherits MemoEdit
-    End Class
-
     ''' <summary>A check box (or, with CheckBoxOptions.Style Radio, a radio button among the check edits of its parent).</summary>
     Public Class CheckEdit
         Inherits CheckBox
@@ -1280,105 +1245,17 @@ Namespace DevExpress.XtraEditors
         End Sub
     End Class
 
-    ''' <summary>A set of radio buttons from Properties.Items; EditValue is the chosen item's value.</summary>
-    Public Class RadioGroup
-        Inherits Panel
-        Implements ISupportInitialize
-
-        Private ReadOnly _props As New RepositoryItemRadioGroup
-        Private _selectedIndex As Integer = -1
-        Private _building As Boolean
-        Public Event SelectedIndexChanged As EventHandler
-        Public Event EditValueChanged As EventHandler
-        Public Event EditValueChanging As ChangingEventHandler
-
-        Public Sub New()
-            _props.OwnerEdit = Me
-            AddHandler _props.PropertiesChanged, Sub() BuildButtons()
-        End Sub
-
-        Public ReadOnly Property Properties As RepositoryItemRadioGroup
-            Get
-                Return _props
-            End Get
-        End Property
-
-        Public Property SelectedIndex As Integer
-            Get
-                Return _selectedIndex
-            End Get
-            Set(value As Integer)
-                If value < -1 OrElse value >= _props.Items.Count Then value = -1
-                If value = _selectedIndex Then Exit Property
-                Dim oNew = If(value >= 0, _props.Items(value).Value, Nothing)
-                Dim ce As New ChangingEventArgs(EditValue, oNew)
-                RaiseEvent EditValueChanging(Me, ce)
-                If ce.Cancel Then Exit Property
-                _selectedIndex = value
-                SyncChecks()
-                RaiseEvent SelectedIndexChanged(Me, EventArgs.Empty)
-                RaiseEvent EditValueChanged(Me, EventArgs.Empty)
-                _props.RaiseEditValueChanged(Me)
-            End Set
-        End Property
-
-        Public Property EditValue As Object
-            Get
-                Return If(_selectedIndex >= 0 AndAlso _selectedIndex < _props.Items.Count, _props.Items(_selectedIndex).Value, Nothing)
-            End Get
-            Set(value As Object)
-                SelectedIndex = _props.Items.GetItemIndexByValue(value)
-            End Set
-        End Property
-
-        Private Sub BuildButtons()
-            If _building Then Exit Sub
-            _building = True
-            SuspendLayout()
-            Controls.Clear()
-            Dim n = _props.Items.Count
-            Dim iCols = If(_props.Columns > 0, _props.Columns, Math.Max(1, n))
-            Dim iRows = Math.Max(1, CInt(Math.Ceiling(n / iCols)))
-            For i = 0 To n - 1
-                Dim it = _props.Items(i)
-                Dim rb As New RadioButton With {.Text = it.Description, .Enabled = it.Enabled, .Tag = i, .AutoCheck = False,
-                                                .Left = (i Mod iCols) * Math.Max(1, Width \ iCols) + 2, .Top = (i \ iCols) * Math.Max(1, Height \ iRows),
-                                                .Width = Math.Max(20, Width \ iCols - 4), .Height = Math.Max(16, Height \ iRows)}
-                AddHandler rb.Click, Sub(s, e)
-                                         If Not _props.ReadOnly Then SelectedIndex = CInt(CType(s, Control).Tag)
-                                     End Sub
-                Controls.Add(rb)
-            Next
-            ResumeLayout()
-            _building = False
-            SyncChecks()
-        End Sub
-
-        Private Sub SyncChecks()
-            For Each rb As RadioButton In Controls.OfType(Of RadioButton)()
-                rb.Checked = CInt(rb.Tag) = _selectedIndex
-            Next
-        End Sub
-
-        Protected Overrides Sub OnResize(eventargs As EventArgs)
-            MyBase.OnResize(eventargs)
-            If _props IsNot Nothing AndAlso _props.Items.Count > 0 Then BuildButtons()
-        End Sub
-
-        Public Sub BeginInit() Implements ISupportInitialize.BeginInit
-            _props.BeginUpdate()
-        End Sub
-        Public Sub EndInit() Implements ISupportInitialize.EndInit
-            _props.EndUpdate()
-        End Sub
-    End Class
-
     ''' <summary>A checked list of CheckedListBoxItem (value, description, check state).</summary>
     Public Class BaseCheckedListBoxControl
         Inherits CheckedListBox
+        Implements ISupportInitialize
+        Public Sub BeginInit() Implements ISupportInitialize.BeginInit
+        End Sub
+        Public Sub EndInit() Implements ISupportInitialize.EndInit
+        End Sub
 
         ''' <summary>The checked items, as the list's CheckedItems returns them.</summary>
-        Public Class CheckedItemCollection
+        Public Shadows Class CheckedItemCollection
             Inherits List(Of Object)
             Public Sub New(ByVal items As IEnumerable(Of Object))
                 MyBase.New(items)
@@ -1404,7 +1281,7 @@ Namespace DevExpress.XtraEditors
             End Get
         End Property
 
-        Public Property ValueMember As String = ""
+        Public Shadows Property ValueMember As String = ""
         Public Property DisplayMember2 As String = ""
         Public Property CheckMember As String = ""
 
@@ -1437,7 +1314,7 @@ Namespace DevExpress.XtraEditors
         Public Function GetItemValue(ByVal iIndex As Integer) As Object
             Return _items(iIndex).Value
         End Function
-        Public Function GetItemText(ByVal iIndex As Integer) As String
+        Public Shadows Function GetItemText(ByVal iIndex As Integer) As String
             Return _items(iIndex).ToString()
         End Function
         Public Sub CheckAll()
@@ -1540,10 +1417,6 @@ Namespace DevExpress.XtraEditors
         End Sub
     End Class
 
-    Public Class HyperlinkLabelControl
-        Inherits LabelControl
-    End Class
-
     ''' <summary>A push button; Appearance and ImageOptions are put onto the Button.</summary>
     Public Class SimpleButton
         Inherits Button
@@ -1587,32 +1460,6 @@ Namespace DevExpress.XtraEditors
                 ApplyImageLocation(Me, value)
             End Set
         End Property
-    End Class
-
-    Public Class DropDownButton
-        Inherits SimpleButton
-        Public Property DropDownControl As Object
-    End Class
-
-    Public Class CheckButton
-        Inherits SimpleButton
-        Public Event CheckedChanged As EventHandler
-        Private _checked As Boolean
-        Public Property Checked As Boolean
-            Get
-                Return _checked
-            End Get
-            Set(value As Boolean)
-                If _checked = value Then Exit Property
-                _checked = value
-                FlatStyle = If(value, FlatStyle.Flat, FlatStyle.Standard)
-                RaiseEvent CheckedChanged(Me, EventArgs.Empty)
-            End Set
-        End Property
-        Protected Overrides Sub OnClick(e As EventArgs)
-            Checked = Not Checked
-            MyBase.OnClick(e)
-        End Sub
     End Class
 
     ''' <summary>A panel; BorderStyle takes the DevExpress border kinds.</summary>
@@ -1749,26 +1596,6 @@ Namespace DevExpress.XtraEditors
         Public Property SvgImage As Object
     End Class
 
-    Public Class XtraUserControl
-        Inherits UserControl
-        Private ReadOnly _appearance As New AppearanceObject
-        Public Sub New()
-            AddHandler _appearance.Changed, Sub() _appearance.ApplyTo(Me)
-        End Sub
-        Public ReadOnly Property Appearance As AppearanceObject
-            Get
-                Return _appearance
-            End Get
-        End Property
-        Public ReadOnly Property LookAndFeel As New DevExpress.LookAndFeel.UserLookAndFeel
-    End Class
-
-    Public Class XtraScrollableControl
-        Inherits ScrollableControl
-        Public ReadOnly Property Appearance As New AppearanceObject
-        Public ReadOnly Property LookAndFeel As New DevExpress.LookAndFeel.UserLookAndFeel
-    End Class
-
     ''' <summary>A progress bar; Position is its value, Properties its range and step.</summary>
     Public Class ProgressBarControl
         Inherits ProgressBar
@@ -1819,16 +1646,10 @@ Namespace DevExpress.XtraEditors
         End Sub
     End Class
 
-    Public Class MarqueeProgressBarControl
-        Inherits ProgressBarControl
-        Public Sub New()
-            Style = ProgressBarStyle.Marquee
-        End Sub
-    End Class
-
     ''' <summary>A picture; EditValue takes an Image or the bytes of one.</summary>
     Public Class PictureEdit
         Inherits PictureBox
+        Implements ISupportInitialize
         Private ReadOnly _props As New RepositoryItemPictureEdit
         Public Event EditValueChanged As EventHandler
 
@@ -1847,6 +1668,12 @@ Namespace DevExpress.XtraEditors
                 Return _props
             End Get
         End Property
+        Public Shadows Sub BeginInit() Implements ISupportInitialize.BeginInit
+            _props.BeginUpdate()
+        End Sub
+        Public Shadows Sub EndInit() Implements ISupportInitialize.EndInit
+            _props.EndUpdate()
+        End Sub
         Public ReadOnly Property LookAndFeel As New DevExpress.LookAndFeel.UserLookAndFeel
         Public Property EditValue As Object
             Get
@@ -1972,6 +1799,10 @@ Namespace DevExpress.XtraEditors
             End Set
         End Property
 
+        Public Sub SetPanelCollapsed(ByVal bCollapsed As Boolean)
+            Collapsed = bCollapsed
+        End Sub
+
         Private Sub ApplyCollapse()
             Panel1Collapsed = _collapsed AndAlso _collapsePanel = SplitCollapsePanel.Panel1
             Panel2Collapsed = _collapsed AndAlso _collapsePanel = SplitCollapsePanel.Panel2
@@ -1987,9 +1818,9 @@ Namespace DevExpress.XtraEditors
             End Set
         End Property
 
-        Public Sub BeginInit() Implements ISupportInitialize.BeginInit
+        Public Shadows Sub BeginInit() Implements ISupportInitialize.BeginInit
         End Sub
-        Public Sub EndInit() Implements ISupportInitialize.EndInit
+        Public Shadows Sub EndInit() Implements ISupportInitialize.EndInit
             ApplyPosition()
         End Sub
     End Class
@@ -2009,43 +1840,6 @@ Namespace DevExpress.XtraEditors
                 MyBase.BorderStyle = If(value = BorderStyles.NoBorder OrElse value = BorderStyles.Default, System.Windows.Forms.BorderStyle.None, ToFormsBorder(value))
             End Set
         End Property
-    End Class
-
-    ''' <summary>Message boxes (MessageBox.Show).</summary>
-    Public NotInheritable Class XtraMessageBox
-        Private Sub New()
-        End Sub
-        Public Shared Property AllowHtmlText As Boolean
-        Public Shared Function Show(ByVal sText As String) As DialogResult
-            Return MessageBox.Show(sText)
-        End Function
-        Public Shared Function Show(ByVal sText As String, ByVal sCaption As String) As DialogResult
-            Return MessageBox.Show(sText, sCaption)
-        End Function
-        Public Shared Function Show(ByVal sText As String, ByVal sCaption As String, ByVal eButtons As MessageBoxButtons) As DialogResult
-            Return MessageBox.Show(sText, sCaption, eButtons)
-        End Function
-        Public Shared Function Show(ByVal sText As String, ByVal sCaption As String, ByVal eButtons As MessageBoxButtons, ByVal eIcon As MessageBoxIcon) As DialogResult
-            Return MessageBox.Show(sText, sCaption, eButtons, eIcon)
-        End Function
-        Public Shared Function Show(ByVal sText As String, ByVal sCaption As String, ByVal eButtons As MessageBoxButtons, ByVal eIcon As MessageBoxIcon, ByVal eDefault As MessageBoxDefaultButton) As DialogResult
-            Return MessageBox.Show(sText, sCaption, eButtons, eIcon, eDefault)
-        End Function
-        Public Shared Function Show(ByVal owner As IWin32Window, ByVal sText As String) As DialogResult
-            Return MessageBox.Show(owner, sText)
-        End Function
-        Public Shared Function Show(ByVal owner As IWin32Window, ByVal sText As String, ByVal sCaption As String) As DialogResult
-            Return MessageBox.Show(owner, sText, sCaption)
-        End Function
-        Public Shared Function Show(ByVal owner As IWin32Window, ByVal sText As String, ByVal sCaption As String, ByVal eButtons As MessageBoxButtons) As DialogResult
-            Return MessageBox.Show(owner, sText, sCaption, eButtons)
-        End Function
-        Public Shared Function Show(ByVal owner As IWin32Window, ByVal sText As String, ByVal sCaption As String, ByVal eButtons As MessageBoxButtons, ByVal eIcon As MessageBoxIcon) As DialogResult
-            Return MessageBox.Show(owner, sText, sCaption, eButtons, eIcon)
-        End Function
-        Public Shared Function Show(ByVal owner As IWin32Window, ByVal sText As String, ByVal sCaption As String, ByVal eButtons As MessageBoxButtons, ByVal eIcon As MessageBoxIcon, ByVal eDefault As MessageBoxDefaultButton) As DialogResult
-            Return MessageBox.Show(owner, sText, sCaption, eButtons, eIcon, eDefault)
-        End Function
     End Class
 
 End Namespace

@@ -251,6 +251,26 @@ Namespace DevExpress.XtraScheduler
         End Property
     End Class
 
+    Public Class AppointmentLabel
+        Public Sub New(ByVal sDisplayName As String)
+            DisplayName = sDisplayName : MenuCaption = sDisplayName
+        End Sub
+        Public Property DisplayName As String
+        Public Property MenuCaption As String
+        Public Property Color As Color
+        Public Property Id As Object
+    End Class
+
+    Public Class AppointmentLabelCollection
+        Inherits ObjectModel.Collection(Of AppointmentLabel)
+        ''' <summary>Adds a label with the caption and returns it.</summary>
+        Public Function CreateNewLabel(ByVal sDisplayName As String) As AppointmentLabel
+            Dim l As New AppointmentLabel(sDisplayName) With {.Id = Count}
+            Add(l)
+            Return l
+        End Function
+    End Class
+
     Public Class AppointmentCustomFieldMapping
         Public Sub New()
         End Sub
@@ -304,7 +324,7 @@ Namespace DevExpress.XtraScheduler
         Public Property AutoReload As Boolean = True
         Public ReadOnly Property Mappings As New AppointmentMappingInfo
         Public ReadOnly Property CustomFieldMappings As New AppointmentCustomFieldMappingCollection
-        Public ReadOnly Property Labels As New List(Of Object)
+        Public ReadOnly Property Labels As New AppointmentLabelCollection
         Public ReadOnly Property Statuses As New List(Of Object)
 
         Public ReadOnly Property Items As List(Of Appointment)
@@ -347,13 +367,21 @@ Namespace DevExpress.XtraScheduler
 
     Public Class ResourceStorage
         Public Property DataSource As Object
+        Public Property Filter As String = ""
         Public Property DataMember As String = ""
         Public ReadOnly Property Mappings As New ResourceMappingInfo
         Public ReadOnly Property CustomFieldMappings As New AppointmentCustomFieldMappingCollection
     End Class
 
+    Public Class AppointmentDependencyMappingInfo
+        Public Property DependentId As String = ""
+        Public Property ParentId As String = ""
+        Public Property Type As String = ""
+    End Class
+
     Public Class AppointmentDependencyStorage
         Public Property DataSource As Object
+        Public ReadOnly Property Mappings As New AppointmentDependencyMappingInfo
     End Class
 
     ''' <summary>The data of a scheduler: appointments and resources.</summary>
@@ -368,6 +396,7 @@ Namespace DevExpress.XtraScheduler
         Public ReadOnly Property Appointments As New AppointmentStorage
         Public ReadOnly Property Resources As New ResourceStorage
         Public ReadOnly Property AppointmentDependencies As New AppointmentDependencyStorage
+        Public Property TimeZoneId As String = ""
         Public Sub BeginUpdate()
         End Sub
         Public Sub EndUpdate()
@@ -424,13 +453,33 @@ Namespace DevExpress.XtraScheduler
         Public Property AllowDisplayAppointmentForm As Integer
     End Class
 
+    Public Class SchedulerOptionsBehavior
+        Public Property ClientTimeZoneId As String = ""
+    End Class
+
+    Public Class SchedulerOptionsView
+        Public Property ShowOnlyResourceAppointments As Boolean
+    End Class
+
+    Public Class SchedulerViewRepository
+        Public ReadOnly Property GanttView As New SchedulerViewBase
+        Public ReadOnly Property DayView As New DayView
+    End Class
+
     Public Class TimeRuler
         Public Property TimeMarkerVisibility As TimeMarkerVisibility
         Public Property Caption As String = ""
         Public Property Visible As Boolean = True
     End Class
 
+    Public Class AppointmentDisplayOptions
+        Public Property ShowRecurrence As Boolean = True
+        Public Property ShowReminder As Boolean = True
+    End Class
+
     Public Class SchedulerViewBase
+        Public ReadOnly Property AppointmentDisplayOptions As New AppointmentDisplayOptions
+        Public Property ResourcesPerPage As Integer
         Public Property Enabled As Boolean = True
         Public Property ShowMoreButtons As Boolean = True
         Public Sub LayoutChanged()
@@ -441,6 +490,7 @@ Namespace DevExpress.XtraScheduler
         Inherits SchedulerViewBase
         Public ReadOnly Property TimeRulers As New List(Of TimeRuler) From {New TimeRuler}
         Public Property ShowWorkTimeOnly As Boolean
+        Public Property ShowAllDayArea As Boolean = True
         Public Property DayCount As Integer = 1
     End Class
 
@@ -475,6 +525,10 @@ Namespace DevExpress.XtraScheduler
             End Get
         End Property
         Public ReadOnly Property WorkDays As New WorkDaysCollection
+        Public ReadOnly Property LimitInterval As New TimeInterval(DateTime.MinValue, DateTime.MaxValue)
+        Public ReadOnly Property OptionsBehavior As New SchedulerOptionsBehavior
+        Public ReadOnly Property OptionsView As New SchedulerOptionsView
+        Public ReadOnly Property Views As New SchedulerViewRepository
         Public Property Start As DateTime = DateTime.Today
         Public Property ActiveViewType As Integer
         Public Property GroupType As Integer

@@ -41,11 +41,18 @@ Namespace DevExpress.XtraGrid
         Friend Owner As GridControl
         Protected Overrides Function ProcessDialogKey(keyData As Keys) As Boolean
             If Owner IsNot Nothing AndAlso Owner.RaiseProcessGridKey(keyData) Then Return True
+            If EnterMovesToNextColumn(keyData) Then Return ProcessTabKey(Keys.Tab)
             Return MyBase.ProcessDialogKey(keyData)
         End Function
         Protected Overrides Function ProcessDataGridViewKey(e As KeyEventArgs) As Boolean
             If Owner IsNot Nothing AndAlso Owner.RaiseProcessGridKey(e.KeyData) Then Return True
+            If EnterMovesToNextColumn(e.KeyData) Then Return ProcessTabKey(Keys.Tab)
             Return MyBase.ProcessDataGridViewKey(e)
+        End Function
+        ''' <summary>With OptionsNavigation.EnterMoveNextColumn, Enter goes to the next cell as Tab does.</summary>
+        Private Function EnterMovesToNextColumn(ByVal keyData As Keys) As Boolean
+            Dim gv = TryCast(Owner?.MainView, DevExpress.XtraGrid.Views.Grid.GridView)
+            Return gv IsNot Nothing AndAlso gv.OptionsNavigation.EnterMoveNextColumn AndAlso (keyData And Keys.KeyCode) = Keys.Enter AndAlso (keyData And Keys.Modifiers) = Keys.None
         End Function
     End Class
 
@@ -73,6 +80,7 @@ Namespace DevExpress.XtraGrid
             Grid.Owner = Me
             Grid.Dock = DockStyle.Fill
             Grid.BorderStyle = BorderStyle.None
+            BorderStyle = BorderStyle.FixedSingle
             Grid.AutoGenerateColumns = False
             Grid.AllowUserToAddRows = False
             Grid.AllowUserToDeleteRows = False
@@ -612,10 +620,15 @@ Namespace DevExpress.XtraGrid.Columns
                 If View IsNot Nothing Then View.ApplySort()
             End Set
         End Property
-        Public ReadOnly Property AbsoluteIndex As Integer
+        ''' <summary>The column's place in the view's Columns; setting it moves the column there.</summary>
+        Public Property AbsoluteIndex As Integer
             Get
                 Return If(View IsNot Nothing, View.Columns.IndexOf(Me), -1)
             End Get
+            Set(value As Integer)
+                If View Is Nothing Then Exit Property
+                View.Columns.MoveTo(Me, value)
+            End Set
         End Property
         Public ReadOnly Property ColumnType As Type
             Get
@@ -630,6 +643,17 @@ Namespace DevExpress.XtraGrid.Columns
         Public Sub BestFit()
             If View IsNot Nothing Then View.BestFitColumn(Me)
         End Sub
+        ''' <summary>The width that shows the caption and every cell's text of this column.</summary>
+        Public Function GetBestWidth() As Integer
+            Dim fnt = If(AppearanceCell.Options.UseFont, AppearanceCell.Font, Control.DefaultFont)
+            Dim iBest = TextRenderer.MeasureText(GetCaption, fnt).Width + 16
+            If View IsNot Nothing Then
+                For i = 0 To View.RowCount - 1
+                    iBest = Math.Max(iBest, TextRenderer.MeasureText(View.GetRowCellDisplayText(i, Me), fnt).Width + 8)
+                Next
+            End If
+            Return iBest
+        End Function
         Public Overrides Function ToString() As String
             Return GetCaption
         End Function
@@ -673,6 +697,15 @@ Namespace DevExpress.XtraGrid.Columns
             c.Visible = True
             Return c
         End Function
+        Friend Sub MoveTo(ByVal col As GridColumn, ByVal index As Integer)
+            Dim i = IndexOf(col)
+            If i < 0 Then Exit Sub
+            index = Math.Max(0, Math.Min(index, Count - 1))
+            If i = index Then Exit Sub
+            Items.RemoveAt(i)
+            Items.Insert(index, col)
+            _view.ColumnsChanged()
+        End Sub
         Protected Overrides Sub InsertItem(index As Integer, item As GridColumn)
             item.View = _view
             MyBase.InsertItem(index, item)

@@ -624,6 +624,15 @@ Namespace DevExpress.XtraGrid.Views.Base
                 _unbound(k)(sFieldName.ToLowerInvariant()) = oValue
             End If
             InvalidateRow(iRowHandle)
+            ' An open editor on that row would write its old text back when it closes: it takes the new value.
+            Dim g = InnerGrid
+            If g IsNot Nothing AndAlso g.IsCurrentCellInEditMode AndAlso g.CurrentCell IsNot Nothing AndAlso g.CurrentCell.RowIndex = ResolveHandle(iRowHandle) Then
+                Try
+                    g.RefreshEdit()
+                    _editStartValue = GetRowCellValue(iRowHandle, ColumnOfGridColumn(g.CurrentCell.ColumnIndex))
+                Catch
+                End Try
+            End If
             RaiseEvent CellValueChanged(Me, New CellValueChangedEventArgs(ResolveHandle(iRowHandle), If(_columns.ColumnByFieldName(sFieldName), New GridColumn With {.FieldName = sFieldName}), oValue))
         End Sub
         Public Sub SetRowCellValue(ByVal iRowHandle As Integer, ByVal oColumn As GridColumn, ByVal oValue As Object)
@@ -932,6 +941,7 @@ Namespace DevExpress.XtraGrid.Views.Base
             AddHandler g.Sorted, AddressOf Grid_Sorted
             AddHandler g.DataBindingComplete, AddressOf Grid_DataBindingComplete
             AddHandler g.CellParsing, AddressOf Grid_CellParsing
+            AddHandler g.CellContentClick, AddressOf Grid_CellContentClick
             BuildGridColumns()
         End Sub
 
@@ -951,6 +961,7 @@ Namespace DevExpress.XtraGrid.Views.Base
                 RemoveHandler g.Sorted, AddressOf Grid_Sorted
                 RemoveHandler g.DataBindingComplete, AddressOf Grid_DataBindingComplete
                 RemoveHandler g.CellParsing, AddressOf Grid_CellParsing
+                RemoveHandler g.CellContentClick, AddressOf Grid_CellContentClick
             End If
             MyBase.Detach()
         End Sub
@@ -1039,7 +1050,7 @@ Namespace DevExpress.XtraGrid.Views.Base
                             chk.ThreeState = ri.AllowGrayed
                         End If
                         dgc = chk
-                    ElseIf TypeOf col.ColumnEdit Is RepositoryItemComboBox AndAlso CType(col.ColumnEdit, RepositoryItemComboBox).Items.All(Function(o) TypeOf o Is String) Then
+                    ElseIf TypeOf col.ColumnEdit Is RepositoryItemComboBox AndAlso CType(col.ColumnEdit, RepositoryItemComboBox).Items.Cast(Of Object).All(Function(o) TypeOf o Is String) Then
                         Dim cbo As New DataGridViewComboBoxColumn With {.DisplayStyle = DataGridViewComboBoxDisplayStyle.ComboBox, .FlatStyle = FlatStyle.Flat}
                         For Each o In CType(col.ColumnEdit, RepositoryItemComboBox).Items
                             cbo.Items.Add(o)
@@ -1324,8 +1335,41 @@ Namespace DevExpress.XtraGrid.Views.Base
             SetFocusedColumnInternal(ColumnOfGridColumn(g.CurrentCell.ColumnIndex))
         End Sub
 
+        Private _checkRaised As Boolean
+
+        ''' <summary>Raises the check editor's CheckedChanged for a tick that reached the row without passing the dirty state (Mono).</summary>
+        Private Sub RaiseCheckedChangedIfMissed(ByVal col As GridColumn, ByVal v As Object)
+            Dim ri = TryCast(col.ColumnEdit, RepositoryItemCheckEdit)
+            If ri Is Nothing Then Exit Sub
+            If _checkRaised Then
+                _checkRaised = False
+                Exit Sub
+            End If
+            Dim editor As New DevExpress.XtraEditors.CheckEdit
+            editor.Properties.ValueChecked = ri.ValueChecked : editor.Properties.ValueUnchecked = ri.ValueUnchecked
+            editor.EditValue = v
+            ri.RaiseCheckedChanged(editor)
+        End Sub
+
+        Private Sub Grid_CellContentClick(sender As Object, e As DataGridViewCellEventArgs)
+            Dim g = InnerGrid
+            If g Is Nothing OrElse e.RowIndex < 0 OrElse Not TypeOf g.Columns(e.ColumnIndex) Is DataGridViewCheckBoxColumn Then Exit Sub
+            If g.IsCurrentCellDirty Then Grid_DirtyStateChanged(sender, EventArgs.Empty)
+        End Sub
+
         Private Sub Grid_DirtyStateChanged(sender As Object, e As EventArgs)
             Dim g = InnerGrid
+            If g IsNot Nothing AndAlso g.IsCurrentCellDirty AndAlso TypeOf g.CurrentCell Is DataGridViewCheckBoxCell Then
+                Dim ri = TryCast(ColumnOfGridColumn(g.CurrentCell.ColumnIndex)?.ColumnEdit, RepositoryItemCheckEdit)
+                If ri IsNot Nothing Then
+                    Dim oNew = g.CurrentCell.EditedFormattedValue
+                    Dim editor As New DevExpress.XtraEditors.CheckEdit
+                    editor.Properties.ValueChecked = ri.ValueChecked : editor.Properties.ValueUnchecked = ri.ValueUnchecked
+                    editor.CheckState = If(TypeOf oNew Is CheckState, CType(oNew, CheckState), If(CBool(If(oNew, False)), CheckState.Checked, CheckState.Unchecked))
+                    ri.RaiseCheckedChanged(editor)
+                    _checkRaised = True
+                End If
+            End If
             If g IsNot Nothing AndAlso g.IsCurrentCellDirty AndAlso (TypeOf g.CurrentCell Is DataGridViewCheckBoxCell OrElse TypeOf g.CurrentCell Is DataGridViewComboBoxCell) Then
                 g.CommitEdit(DataGridViewDataErrorContexts.Commit)
             End If
@@ -1360,6 +1404,7 @@ Namespace DevExpress.XtraGrid.Views.Base
                 If Object.Equals(v, _editStartValue) Then Exit Sub
                 _editStartValue = v
             End If
+            If TypeOf g.Columns(e.ColumnIndex) Is DataGridViewCheckBoxColumn Then RaiseCheckedChangedIfMissed(col, v)
             col.ColumnEdit?.RaiseEditValueChanged(Me)
             RaiseEvent CellValueChanged(Me, New CellValueChangedEventArgs(e.RowIndex, col, v))
         End Sub
@@ -1466,6 +1511,11 @@ Namespace DevExpress.XtraGrid.Views.Base
             If app.Options.UseBackColor AndAlso Not app.BackColor.IsEmpty Then e.CellStyle.BackColor = app.BackColor
             If app.Options.UseForeColor AndAlso Not app.ForeColor.IsEmpty Then e.CellStyle.ForeColor = app.ForeColor
             If app.Options.UseFont AndAlso app.Font IsNot Nothing Then e.CellStyle.Font = app.Font
+            ' Without the focused-row appearance a selected row keeps its own colours.
+            If Not _optionsSelection.EnableAppearanceFocusedRow Then
+                e.CellStyle.SelectionBackColor = If(e.CellStyle.BackColor.IsEmpty, g.DefaultCellStyle.BackColor, e.CellStyle.BackColor)
+                e.CellStyle.SelectionForeColor = If(e.CellStyle.ForeColor.IsEmpty, g.DefaultCellStyle.ForeColor, e.CellStyle.ForeColor)
+            End If
         End Sub
 
         Private ReadOnly Property HasCustomDisplayText As Boolean
@@ -1734,6 +1784,7 @@ Namespace DevExpress.XtraGrid.Views.Grid
             g.AutoSizeColumnsMode = If(_optionsView.ColumnAutoWidth, DataGridViewAutoSizeColumnsMode.Fill, DataGridViewAutoSizeColumnsMode.None)
             g.AllowUserToOrderColumns = OptionsCustomization.AllowColumnMoving
             g.AllowUserToResizeColumns = OptionsCustomization.AllowColumnResizing
+            g.StandardTab = Not OptionsNavigation.UseTabKey
             g.SelectionMode = If(OptionsSelection.MultiSelectMode = GridMultiSelectMode.CellSelect OrElse (OptionsBehavior.Editable AndAlso Not OptionsBehavior.ReadOnly), DataGridViewSelectionMode.CellSelect, DataGridViewSelectionMode.FullRowSelect)
             If Not OptionsCustomization.AllowSort Then
                 For Each c As DataGridViewColumn In g.Columns

@@ -189,11 +189,6 @@ Namespace DevExpress.XtraReports.UI
         Public Property FormatString As String = ""
     End Class
 
-    Public Class XRRichText
-        Inherits XRLabel
-        Public Property Rtf As String = ""
-    End Class
-
     Public Class XRPageInfo
         Inherits XRLabel
         Public Property PageInfo As PageInfo = PageInfo.NumberOfTotal
@@ -209,13 +204,6 @@ Namespace DevExpress.XtraReports.UI
         Public Property LineStyle As Drawing2D.DashStyle
         Friend Overrides Sub CollectText(lines As List(Of String))
         End Sub
-    End Class
-
-    Public Class XRPictureBox
-        Inherits XRControl
-        Public Property Image As Image
-        Public Property ImageUrl As String = ""
-        Public Property Sizing As Integer
     End Class
 
     Public Class XRTableCell
@@ -298,9 +286,9 @@ Namespace DevExpress.XtraReports.UI
                 Return _rows
             End Get
         End Property
-        Public Sub BeginInit()
+        Public Shadows Sub BeginInit()
         End Sub
-        Public Sub EndInit()
+        Public Shadows Sub EndInit()
         End Sub
         Public Sub AdjustSize()
         End Sub
@@ -321,40 +309,12 @@ Namespace DevExpress.XtraReports.UI
         Public Property PrintOn As Integer
     End Class
 
-    Public Class TopMarginBand
-        Inherits Band
-    End Class
-    Public Class BottomMarginBand
-        Inherits Band
-    End Class
-    Public Class ReportHeaderBand
-        Inherits Band
-    End Class
-    Public Class ReportFooterBand
-        Inherits Band
-    End Class
     Public Class PageHeaderBand
-        Inherits Band
-    End Class
-    Public Class PageFooterBand
-        Inherits Band
-    End Class
-    Public Class GroupHeaderBand
-        Inherits Band
-        Public ReadOnly Property GroupFields As New List(Of GroupField)
-    End Class
-    Public Class GroupFooterBand
         Inherits Band
     End Class
     Public Class DetailBand
         Inherits Band
         Public ReadOnly Property SortFields As New List(Of GroupField)
-    End Class
-    Public Class DetailReportBand
-        Inherits Band
-        Public Property DataSource As Object
-        Public Property DataMember As String = ""
-        Public ReadOnly Property Bands As New BandCollection(Me)
     End Class
 
     Public Class GroupField

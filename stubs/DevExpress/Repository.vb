@@ -303,7 +303,11 @@ Namespace DevExpress.XtraEditors.Controls
     Public Class EditorButtonCollection
         Inherits ObjectModel.Collection(Of EditorButton)
         Public Event CollectionChanged As EventHandler
+        ''' <summary>True while the collection holds only the buttons the editor made itself.</summary>
+        Friend DefaultsOnly As Boolean
+        ''' <summary>Adds the buttons; the editor's own default buttons give way to the ones a designer lists.</summary>
         Public Sub AddRange(ByVal buttons As EditorButton())
+            If DefaultsOnly Then Clear()
             For Each b In buttons
                 Add(b)
             Next
@@ -331,6 +335,7 @@ Namespace DevExpress.XtraEditors.Controls
             Renumber()
         End Sub
         Private Sub Renumber()
+            DefaultsOnly = False
             For i = 0 To Count - 1
                 Me(i).Index = i
             Next
@@ -397,18 +402,41 @@ Namespace DevExpress.XtraEditors.Controls
         ButtonClick = 4
     End Enum
 
-    ''' <summary>Items of a ComboBoxEdit.</summary>
+    ''' <summary>Items of a ComboBoxEdit (a CollectionBase, as callers cast it).</summary>
     Public Class ComboBoxItemCollection
-        Inherits ObjectModel.Collection(Of Object)
+        Inherits CollectionBase
         Public Event CollectionChanged As EventHandler
         Private _update As Integer
+        Public Function Add(ByVal item As Object) As Integer
+            Return List.Add(item)
+        End Function
         Public Sub AddRange(ByVal items As IEnumerable)
             BeginUpdate()
             For Each o In items
-                Add(o)
+                List.Add(o)
             Next
             EndUpdate()
         End Sub
+        Public Sub Insert(ByVal index As Integer, ByVal item As Object)
+            List.Insert(index, item)
+        End Sub
+        Public Sub Remove(ByVal item As Object)
+            If List.Contains(item) Then List.Remove(item)
+        End Sub
+        Public Function IndexOf(ByVal item As Object) As Integer
+            Return List.IndexOf(item)
+        End Function
+        Public Function Contains(ByVal item As Object) As Boolean
+            Return List.Contains(item)
+        End Function
+        Default Public Property Item(ByVal index As Integer) As Object
+            Get
+                Return List(index)
+            End Get
+            Set(value As Object)
+                List(index) = value
+            End Set
+        End Property
         Public Sub BeginUpdate()
             _update += 1
         End Sub
@@ -416,17 +444,17 @@ Namespace DevExpress.XtraEditors.Controls
             _update = Math.Max(0, _update - 1)
             Notify()
         End Sub
-        Protected Overrides Sub InsertItem(index As Integer, item As Object)
-            MyBase.InsertItem(index, item) : Notify()
+        Protected Overrides Sub OnInsertComplete(index As Integer, value As Object)
+            Notify()
         End Sub
-        Protected Overrides Sub RemoveItem(index As Integer)
-            MyBase.RemoveItem(index) : Notify()
+        Protected Overrides Sub OnRemoveComplete(index As Integer, value As Object)
+            Notify()
         End Sub
-        Protected Overrides Sub ClearItems()
-            MyBase.ClearItems() : Notify()
+        Protected Overrides Sub OnClearComplete()
+            Notify()
         End Sub
-        Protected Overrides Sub SetItem(index As Integer, item As Object)
-            MyBase.SetItem(index, item) : Notify()
+        Protected Overrides Sub OnSetComplete(index As Integer, oldValue As Object, newValue As Object)
+            Notify()
         End Sub
         Private Sub Notify()
             If _update = 0 Then RaiseEvent CollectionChanged(Me, EventArgs.Empty)
@@ -467,6 +495,16 @@ Namespace DevExpress.XtraEditors.Controls
             Set(value As Boolean)
                 CheckState = If(value, CheckState.Checked, CheckState.Unchecked)
             End Set
+        End Property
+        ''' <summary>A field of the row the item holds as its Value (callers index checked items by field name).</summary>
+        Default Public ReadOnly Property Item(ByVal sFieldName As String) As Object
+            Get
+                If TypeOf Value Is DataRowView Then Return CType(Value, DataRowView)(sFieldName)
+                If TypeOf Value Is DataRow Then Return CType(Value, DataRow)(sFieldName)
+                If Value Is Nothing Then Return Nothing
+                Dim pd = TypeDescriptor.GetProperties(Value).Find(sFieldName, True)
+                Return If(pd Is Nothing, Nothing, pd.GetValue(Value))
+            End Get
         End Property
         Public Overrides Function ToString() As String
             Return If(String.IsNullOrEmpty(Description), Convert.ToString(Value), Description)
@@ -518,46 +556,6 @@ Namespace DevExpress.XtraEditors.Controls
         End Sub
     End Class
 
-    Public Class RadioGroupItem
-        Public Sub New()
-        End Sub
-        Public Sub New(ByVal oValue As Object, ByVal sDescription As String)
-            Value = oValue : Description = sDescription
-        End Sub
-        Public Sub New(ByVal oValue As Object, ByVal sDescription As String, ByVal bEnabled As Boolean)
-            Value = oValue : Description = sDescription : Enabled = bEnabled
-        End Sub
-        Public Property Value As Object
-        Public Property Description As String
-        Public Property Enabled As Boolean = True
-        Public Property Tag As Object
-    End Class
-
-    Public Class RadioGroupItemCollection
-        Inherits ObjectModel.Collection(Of RadioGroupItem)
-        Public Event CollectionChanged As EventHandler
-        Public Sub AddRange(ByVal items As RadioGroupItem())
-            For Each i In items
-                Add(i)
-            Next
-        End Sub
-        Public Function GetItemIndexByValue(ByVal oValue As Object) As Integer
-            For i = 0 To Count - 1
-                If Object.Equals(Me(i).Value, oValue) Then Return i
-            Next
-            Return -1
-        End Function
-        Protected Overrides Sub InsertItem(index As Integer, item As RadioGroupItem)
-            MyBase.InsertItem(index, item) : RaiseEvent CollectionChanged(Me, EventArgs.Empty)
-        End Sub
-        Protected Overrides Sub RemoveItem(index As Integer)
-            MyBase.RemoveItem(index) : RaiseEvent CollectionChanged(Me, EventArgs.Empty)
-        End Sub
-        Protected Overrides Sub ClearItems()
-            MyBase.ClearItems() : RaiseEvent CollectionChanged(Me, EventArgs.Empty)
-        End Sub
-    End Class
-
     Public Class LookUpColumnInfo
         Public Sub New()
         End Sub
@@ -599,6 +597,7 @@ Namespace DevExpress.XtraEditors.Repository
     ''' <summary>Settings of an editor (its Properties) or of a grid column's in-place editor; Changed tells the owning editor to apply them.</summary>
     Public Class RepositoryItem
         Inherits Component
+        Implements ISupportInitialize
         Friend Event PropertiesChanged As EventHandler
         Private ReadOnly _appearance As New AppearanceObject
         Private _readOnly As Boolean
@@ -679,10 +678,10 @@ Namespace DevExpress.XtraEditors.Repository
             _suspend = Math.Max(0, _suspend - 1)
             OnChanged()
         End Sub
-        Public Sub BeginInit()
+        Public Sub BeginInit() Implements ISupportInitialize.BeginInit
             BeginUpdate()
         End Sub
-        Public Sub EndInit()
+        Public Sub EndInit() Implements ISupportInitialize.EndInit
             EndUpdate()
         End Sub
         Protected Sub OnChanged()
@@ -794,6 +793,7 @@ Namespace DevExpress.XtraEditors.Repository
 
         Public Sub New()
             _buttons.Add(New EditorButton(DefaultButtonKind))
+            _buttons.DefaultsOnly = True
             AddHandler _buttons.CollectionChanged, Sub() OnChanged()
         End Sub
         Protected Overridable ReadOnly Property DefaultButtonKind As ButtonPredefines
@@ -863,7 +863,7 @@ Namespace DevExpress.XtraEditors.Repository
             MyBase.Assign(item)
             If TypeOf item Is RepositoryItemComboBox Then
                 _items.Clear()
-                _items.AddRange(CType(item, RepositoryItemComboBox).Items.ToList())
+                _items.AddRange(CType(item, RepositoryItemComboBox).Items.Cast(Of Object).ToList())
                 TextEditStyle = CType(item, RepositoryItemComboBox).TextEditStyle
             End If
         End Sub
@@ -919,14 +919,6 @@ Namespace DevExpress.XtraEditors.Repository
             If DisplayFormat.FormatString <> "" Then Return DisplayFormat.FormatString
             Return "HH:mm"
         End Function
-    End Class
-
-    Public Class RepositoryItemSpinEdit
-        Inherits RepositoryItemButtonEdit
-        Public Property MinValue As Decimal
-        Public Property MaxValue As Decimal
-        Public Property Increment As Decimal = 1
-        Public Property IsFloatValue As Boolean = True
     End Class
 
     Public Class RepositoryItemLookUpEditBase
@@ -1041,10 +1033,6 @@ Namespace DevExpress.XtraEditors.Repository
         End Sub
     End Class
 
-    Public Class RepositoryItemGridLookUpEdit
-        Inherits RepositoryItemLookUpEditBase
-    End Class
-
     Public Class RepositoryItemCheckedComboBoxEdit
         Inherits RepositoryItemPopupBase
         Private ReadOnly _items As New CheckedListBoxItemCollection
@@ -1120,6 +1108,11 @@ Namespace DevExpress.XtraEditors.Repository
                 _radioIndex = value : OnChanged()
             End Set
         End Property
+        ''' <summary>Raised by a grid cell of this editor when its box is ticked or cleared (sender is a CheckEdit with the new state).</summary>
+        Public Event CheckedChanged As EventHandler
+        Friend Sub RaiseCheckedChanged(ByVal editor As Object)
+            RaiseEvent CheckedChanged(editor, EventArgs.Empty)
+        End Sub
         Public Property ValueChecked As Object = True
         Public Property ValueUnchecked As Object = False
         Public Property ValueGrayed As Object = Nothing
@@ -1129,31 +1122,6 @@ Namespace DevExpress.XtraEditors.Repository
         Public Property FullFocusRect As Boolean
         Public Property NullStyle As Integer
         Public Property ImageOptions As New ImageOptions
-    End Class
-
-    Public Class RepositoryItemRadioGroup
-        Inherits RepositoryItem
-        Private ReadOnly _items As New RadioGroupItemCollection
-        Private _columns As Integer
-        Public Sub New()
-            AddHandler _items.CollectionChanged, Sub() OnChanged()
-        End Sub
-        Public ReadOnly Property Items As RadioGroupItemCollection
-            Get
-                Return _items
-            End Get
-        End Property
-        Public Property Columns As Integer
-            Get
-                Return _columns
-            End Get
-            Set(value As Integer)
-                _columns = value : OnChanged()
-            End Set
-        End Property
-        Public Property EnableFocusRect As Boolean
-        Public Property ItemsLayout As Integer
-        Public Property GlyphAlignment As HorzAlignment
     End Class
 
     Public Class RepositoryItemPictureEdit
@@ -1210,18 +1178,6 @@ Namespace DevExpress.XtraEditors.Repository
         Public Property EndColor As Color
     End Class
 
-    Public Class RepositoryItemMarqueeProgressBar
-        Inherits RepositoryItemProgressBar
-    End Class
-
-    Public Class RepositoryItemHyperLinkEdit
-        Inherits RepositoryItemButtonEdit
-    End Class
-
-    Public Class RepositoryItemImageComboBox
-        Inherits RepositoryItemComboBox
-    End Class
-
     ''' <summary>The grid's list of in-place editors (GridControl.RepositoryItems).</summary>
     Public Class RepositoryItemCollection
         Inherits ObjectModel.Collection(Of RepositoryItem)
@@ -1230,11 +1186,6 @@ Namespace DevExpress.XtraEditors.Repository
                 If Not Contains(i) Then Add(i)
             Next
         End Sub
-    End Class
-
-    Public Class PersistentRepository
-        Inherits Component
-        Public ReadOnly Property Items As New RepositoryItemCollection
     End Class
 
 End Namespace

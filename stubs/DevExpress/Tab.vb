@@ -47,7 +47,7 @@ Namespace DevExpress.XtraTab
         Public Event SelectedPageChanging As TabPageChangingEventHandler
 
         Public ReadOnly Property AppearancePage As New TabPageAppearance
-        Public ReadOnly Property Appearance As New AppearanceObject
+        Public Shadows ReadOnly Property Appearance As New AppearanceObject
         Public ReadOnly Property LookAndFeel As New DevExpress.LookAndFeel.UserLookAndFeel
         Public Property HeaderAutoFill As DefaultBoolean
         Public Property ClosePageButtonShowMode As Integer

@@ -285,6 +285,7 @@ Namespace DevExpress.XtraTreeList
             Tree.HideSelection = False
             Tree.FullRowSelect = True
             Tree.BorderStyle = BorderStyle.None
+            BorderStyle = BorderStyle.FixedSingle
             Controls.Add(Tree)
             AddHandler Tree.AfterSelect, AddressOf Tree_AfterSelect
             AddHandler Tree.BeforeCheck, AddressOf Tree_BeforeCheck
@@ -1337,6 +1338,9 @@ Namespace DevExpress.XtraTreeList.Nodes
                 TreeNodes.Add(node.TreeNode)
             End If
             RefreshSubtree(node)
+            ' As in a tree list, the first node added to an empty list takes the focus.
+            Dim tl = TreeList
+            If tl IsNot Nothing AndAlso tl.FocusedNode Is Nothing AndAlso _parent Is Nothing AndAlso _list.Count = 1 Then tl.FocusedNode = node
         End Sub
 
         Private Shared Sub RefreshSubtree(ByVal node As TreeListNode)

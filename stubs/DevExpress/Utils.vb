@@ -317,14 +317,6 @@ Namespace DevExpress.Utils
         End Sub
     End Class
 
-    Public Class AppearanceObjectEx
-        Inherits AppearanceObject
-    End Class
-
-    Public Class AppearanceDefault
-        Inherits AppearanceObject
-    End Class
-
     ''' <summary>Images of controls and buttons, set by the designers.</summary>
     Public Class ImageOptions
         Public Event Changed As EventHandler
@@ -410,19 +402,6 @@ Namespace DevExpress.Utils
         End Sub
     End Class
 
-    Public Class ToolTipController
-        Inherits Component
-        Public Sub New()
-        End Sub
-        Public Sub New(ByVal container As IContainer)
-            If container IsNot Nothing Then container.Add(Me)
-        End Sub
-    End Class
-
-    Public Class SuperToolTip
-        Public Property Text As String
-    End Class
-
 End Namespace
 
 Namespace DevExpress.Utils.Layout
@@ -459,6 +438,13 @@ Namespace DevExpress.Utils.Layout
     ''' <summary>A grid of cells laid out over a TableLayoutPanel.</summary>
     Public Class TablePanel
         Inherits TableLayoutPanel
+        Implements ISupportInitialize
+        Public Sub BeginInit() Implements ISupportInitialize.BeginInit
+            SuspendLayout()
+        End Sub
+        Public Sub EndInit() Implements ISupportInitialize.EndInit
+            ResumeLayout()
+        End Sub
 
         Public Class ColumnCollection
             Inherits List(Of TablePanelColumn)

@@ -6,9 +6,12 @@ Namespace Global.LANTAVIA.Interfaces
     ''' <summary>
     ''' A pricing code with its pricing tables: the search values it takes from each kind of
     ''' document and the rules of its tables. Implemented by DBStructure.clsNewPricingCodeVariables,
-    ''' and compiled in DBStructure because it names that class and WMS_PricingDetail.
+    ''' and compiled in DBStructure because it names that class and WMS_PricingDetail. It takes on
+    ''' IPricingCode, whose members the class implements under that name.
     ''' </summary>
     Public Interface INewPricingCodeVariables
+        Inherits IPricingCode
+
         Property eInternalPricingEnum As enumInternalPricingCode
         Property prmPricingCode As cls_Param
         Property CodeTablesList As List(Of cls_PricingTable)
@@ -31,10 +34,11 @@ Namespace Global.LANTAVIA.Interfaces
         Function GetTableValuesFromDataset(ByVal dtsSearchResults As DataSet, ByVal eTableEnum As enumPricingTableType) As List(Of Long)
         Function GetAllMatchedCriteria(ByVal typDocument As Object, ByVal eTableMustFind As enumPricingTableType, ByVal eTableValuesToReturn As enumPricingTableType, ByRef lstServiceCodes As List(Of Long)) As Boolean
         Function LoadAllExtraChargePricingCodes(ByVal typConsignment As cls_TMS_Consignment, ByVal lstAllChargeableProductIDs As List(Of Long), Optional ByVal IncludeNonSpecific As Boolean = True) As List(Of DBStructure.clsNewPricingCodeVariables)
-        Function AssignValuesToPricingCode(ByRef typManifest As cls_TMS_Manifest) As cls_PricingSearch
-        Function AssignValuesToPricingCode(ByVal typSalesOrder As cls_SalesOrder, Optional ByVal lOrderLineIndex As Long = 0) As cls_PricingSearch
-        Function AssignValuesToPricingCode(ByVal typStockOrder As cls_StockOrder, Optional ByVal lOrderLineIndex As Long = 0) As cls_PricingSearch
-        Function AssignValuesToPricingCode(ByRef typWMSPricingDetail As DBStructure.WMS_PricingDetail) As cls_PricingSearch
+        Overloads Function AssignValuesToPricingCode(ByRef typManifest As cls_TMS_Manifest) As cls_PricingSearch
+        Overloads Function AssignValuesToPricingCode(ByVal typSalesOrder As cls_SalesOrder, Optional ByVal lOrderLineIndex As Long = 0) As cls_PricingSearch
+        Overloads Function AssignValuesToPricingCode(ByVal typStockOrder As cls_StockOrder, Optional ByVal lOrderLineIndex As Long = 0) As cls_PricingSearch
+        Overloads Function AssignValuesToPricingCode(ByRef typWMSPricingDetail As DBStructure.WMS_PricingDetail) As cls_PricingSearch
+        Function GetSQL_PricingCode(ByVal typPricingSearch As cls_PricingSearch, ByVal eGridOptions As eGridContents) As String
     End Interface
 
 End Namespace

@@ -81,7 +81,14 @@ namespace LANTAVIA.Enums
         PODSignOnGlass = 38,
         PODManual = 39,
         // Names the callers use for the members above.
-        Update = Edit, MODIFY = Edit, Add = Entry, Insert = Entry
+        Update = Edit, MODIFY = Edit, Add = Entry, Insert = Entry,
+        // Names the callers use for the members above.
+        Reverse_Despatch_To_Office = ReverseDespatched, AA_EXPORTED = Export,
+        // Members the callers use that the list above did not hold.
+        Verified = 40, Reverse_In_Transit = 41, Receipt_Stock = 42, CancelOrder = 43,
+        seCustomerOrder_RemovedFromBulkSlip = 44, seCustomerOrder_AddedToBulkSlip = 45,
+        Update_StockOrder_Receipting = 46, Update_StockOrder_Finance = 47, Update_StockOrder = 48,
+        eReleasedForPicking = 49, eHeldForPicking = 50
     }
 
     public enum EnumCRMEmailType
@@ -97,18 +104,33 @@ namespace LANTAVIA.Enums
         ForWebUser_ConnoteChanged = 4,
         ForDebtor = 5,
         ForActualsDifferent = 6,  // Email sent to Office Administrator alerting them that an actual freight charge is different from the quote freight charge
+        // Names the callers use for the members above.
+        QUOTE = ForWebUser_Quote,
+        // Members the callers use that the list above did not hold.
+        ADHOC_SENDER = 7, QUOTE_REMINDER = 8, NON_PICKUP = 9, PICKUP_SENDER = 10, POD = 11,
+        Manifest = 12, Depot_Manifest = 13, Surcharge_Manifest = 14, Transfer_Manifest = 15,
+        SenderInstructions = 16, Receipt = 17, eAcknowledgement = 18
     }
 
     public enum EnumConsignmentExtraChargesTable
     {
         ConsignmentExtraCharges = 1,
         ConsignmentTemplateExtraCharges = 2,
+        // Names the callers use for the members above.
+        normal = ConsignmentExtraCharges, ConsignExtraCharge = ConsignmentExtraCharges,
+        template = ConsignmentTemplateExtraCharges, Consignment = ConsignmentExtraCharges,
+        TMS_ConsignmentExtraCharges = ConsignmentExtraCharges
     }
 
     public enum EnumConsignmentLineTable
     {
         ConsignmentLine = 1,
         ConsignmentTemplateLine = 2,
+        // Names the callers use for the members above.
+        Consign = ConsignmentLine, Template = ConsignmentTemplateLine, Consignment = ConsignmentLine,
+        TMS_ConsignmentLine = ConsignmentLine,
+        // Members the callers use that the list above did not hold.
+        TMS_CNItemLine = 3, InActual = 4
     }
 
     public enum EnumCostDiplayMethod
@@ -218,7 +240,73 @@ namespace LANTAVIA.Enums
         PALLET_LOAD = PalletLoad, Stock_Order_QA = StockOrderQA,
         Pickup_Notification = PickupNotification, ConsignmentPOD = Consignment_POD,
         Subcontractor_Payment = SubcontractorPayment,
-        Consignment_PickupInTransitAlert = Consignment_Pickup_InTransit_Alert
+        Consignment_PickupInTransitAlert = Consignment_Pickup_InTransit_Alert,
+        // Names the callers use for the members above.
+        eConsignmentAuditLog_NonUse = Consignment_AuditLog, POD = Consignment_POD,
+        FMS_DebtorInvoice = Invoice, FMS_DebtorStatement = DebtorStatement,
+        Consignment_InvoiceCustSummary = ConsignInvoiceCustSummary,
+        FMS_CreditorInvoice = CreditorInvoice, FMS_CreditorPayment = Remittance,
+        FMS_DebtorServiceInvoice = ServiceInvoice, FMS_Creditor_PurchaseOrder = PurchaseOrder,
+        PurchaseForeignOrder = PurchaseOrder, WMS_PalletLoad = PalletLoad, CRMNote = CRM_Notes,
+        PICKUP_SENDER = PickupNotification, Statement_Debtor = DebtorStatement,
+        CreditNotes_Debtor = CreditNotes, Consignment_Depot = Consignment_ForDepot,
+        SalesOrderProformaInvoiceAddUpdate = ProFormaInvoice_SalesOrder, CreditNote = CreditNotes,
+        RejectOrderAdminHead = RejectedCustomerOrder, eExport_CTC = Consignment_Created_Alert,
+        eExport_NextJob = Consignment_NextJob_Alert,
+        MANIFESTCONSIGNMENTNONSCANNEDALERT = ManifestNonScannedConsignmentAlert,
+        Consignment_In_Transit = Consignment_InTransit_Alert,
+        ManifestConsignmentDocket = Manifest_With_Consignments, CustomerOrders = CustomerOrder,
+        // Members the callers use that the list above did not hold.
+        Generic = 302, Charge = 303, PickupAdded = 304, Pickup = 305, InTransit = 306,
+        InProcess = 307, Delivery = 308, DeliveryRun = 309, DeliveryAdded = 310,
+        LinehaulDepart = 311, LinehaulArrive = 312, LinehaulAdded = 313, StockOrderAdded = 314,
+        StockOrderClosed = 315, CustomerOrderAdded = 316, CustomerOrderClosed = 317,
+        CreateStockOrder = 318, ChangeCurrentWarehouse = 319, Putaway = 320,
+        WarehouseLocationChange = 321, CreateConsignment = 322, CreateCustomerOrder = 323,
+        TaskCompleted = 324, NoPickupQty = 325, NoPickupZero = 326, NoPickupOvers = 327,
+        Consignment_Manifest = 328, Consignment_Depot_Manifest = 329,
+        Consignment_MainDepot_Manifest = 330, Consignment_SenderInstructions = 331,
+        Consignment_Receipt = 332, ConsignmentInTransitAlert_DeliveryDriver = 333,
+        InvoicePackingListDocument = 334, InvoiceDocument = 335, HouseAirWayBill = 336,
+        eMailStatus_PostInvoice = 337, DMS_FinanceDocument = 338, Debtor = 339,
+        ConsignmentList = 340, Consignment = 341, eMailStatus_PreInvoiceCharge = 342,
+        AutoEmail_ABMNotification = 343, AutoEmail_DailyJobCompletedNightly = 344,
+        eMailStatus_PreDOCUMENT = 345, eMailStatus_PreNotifyPOD = 346, JobJobTypeErrors = 347,
+        AutoEmail_MissedDocumentCharges = 348, REPORT_SQL = 349, eMailStatus_PickingList = 350,
+        eMailStatus_PalletList = 351, PalletList = 352, Mod = 353, ModelCheckSheet = 354,
+        eMailStatus_PostModCheck = 355, CostCode = 356, JobMKD = 357, eMailStatus_PostPODCheck = 358,
+        eMailStatus_PostClearanceUpdate = 359, eMailStatus_PostUserDefined = 360,
+        EmailSMSReports = 361, Camera = 362, CameraImage = 363, Location = 364, User = 365,
+        eMailStatus_PostAutoATD = 366, eMailStatus_PostAutoValidations = 367,
+        AutoEmail_EventFirst = 368, AutoEmail_EventLast = 369, AutoSMS_EventFirst = 370,
+        AutoSMS_EventLast = 371, Manifest = 372, Transport = 373, tblDebtor = 374,
+        Notification_AccountIsSetup = 375, Notification_AccountIsSetup_Admin = 376,
+        Notification_AccountIsSetup_Ad_Hoc = 377, Notification_AccountIsUpdated = 378,
+        Notification_AccountIsUpdated_Admin = 379, Notification_AccountIsUpdated_Ad_Hoc = 380,
+        Notification_MedicalReview_Manager = 381, Notification_MedicalReview_Manager_Admin = 382,
+        Notification_MedicalReview_NoManager = 383, Notification_MedicalReview_NoManager_Admin = 384,
+        Notification_MedicalReview_Completed = 385, Notification_MedicalReview_Completed_Admin = 386,
+        Notification_MedicalReview_Completed_ND = 387,
+        Notification_MedicalReview_NeedsScheduled = 388,
+        Notification_MedicalReview_NeedsScheduled_Admin = 389,
+        Notification_MedicalReview_NeedsScheduled_ND = 390,
+        Notification_MedicalReview_Ombudsman = 391, Notification_MedicalReview_Ombudsman_Admin = 392,
+        Notification_MedicalReview_Ombudsman_ND = 393,
+        Notification_MedicalReview_Completed_DM_BEI = 394,
+        Notification_MedicalReview_Completed_DM_NBEI = 395,
+        Notification_Template_Completed_Manager = 396,
+        Notification_Template_Completed_NoManager = 397, Notification_Template_Pending_Manager = 398,
+        Notification_Template_Pending_NoManager = 399, DespatchOrder_SenderNotification = 400,
+        Quotation = 401, NON_PICKUP = 402, MedicationAlerts_Depot = 403, Pallet_Depot = 404,
+        LabelScanForm_WebUser = 405, WebComments_WebUser = 406,
+        DriverPickUpDeliveryConsignments_PalletLoad = 407, CreditorCreditNote = 408, Sales = 409,
+        Support_Issue = 410, Support_Quote = 411, Support_Credit_Logged = 412,
+        ManifestDocket_WithoutCN = 413,
+        // Names the callers use for the members above.
+        Quote = SalesOrderQuote, RunType_3003_CNPreDeliveryEmailConfirmation = ConsignPreDelivery,
+        CreditorPayments = Remittance,
+        // Members the callers use that the list above did not hold.
+        Email = 414, Print_LabelReport = 415
     }
 
     /// <summary>
@@ -280,7 +368,12 @@ namespace LANTAVIA.Enums
         // Names the callers use for the members above.
         DebtorStatement = Statement, Remittance = RemittanceAdvice,
         CustomerOrderRejected = RejectedCustomerOrder,
-        ConsignmentTransitAlert = Consignment_InTransit_Alert, Quote = SalesOrder_Quote
+        ConsignmentTransitAlert = Consignment_InTransit_Alert, Quote = SalesOrder_Quote,
+        // Names the callers use for the members above.
+        ConsignPickupInTransitAlert = Consignment_Pickup_InTransit_Alert,
+        Notification = Notifications, ConsignmentInvCustSummary = ConsignInvoiceCustSummary,
+        // Members the callers use that the list above did not hold.
+        DatawizardDocument = 46, ConsignmentQuote = 47, ManifestWithoutConsignments = 48
     }
 
     /// <summary>
@@ -299,6 +392,14 @@ namespace LANTAVIA.Enums
         Web_Pending = 8,
         Cancel = 9,
         CreateEmailFailed = 10,
+        // Names the callers use for the members above.
+        PendingSend = Pending,
+        // Members the callers use that the list above did not hold.
+        Ready = 11, New_ = 12, readytosend = 13, Readytobesent = 14, NEW_val = 15, Waiting = 16,
+        Outstanding = 17, eATD = 18, ImportedSuccessfully = 19, Awaiting = 20, Completed = 21,
+        Aborted = 22, Rejected = 23,
+        // Members the callers use that the list above did not hold.
+        BAD_ADDRESS = 24, Unread = 25
     }
 
     /// <summary>
@@ -356,7 +457,11 @@ namespace LANTAVIA.Enums
         DebtorStatement = Statement, ConsignTransitAlert = Consignment_InTransit_Alert,
         ConsignPickupInTransitAlert = Consignment_Pickup_InTransit_Alert,
         ConsignmentPreDelivery = ConsignPreDelivery, CustomerOrders = CustomerOrder,
-        ConsignmentInvoiceSummary = ConsignInvoiceCustSummary
+        ConsignmentInvoiceSummary = ConsignInvoiceCustSummary,
+        // Names the callers use for the members above.
+        Notification = Notifications, Consignment_NonScanAlert = ManifestConsignmentNonScannedAlert,
+        // Members the callers use that the list above did not hold.
+        API = 43, ManifestWithoutConsignments = 44, DataWizardDocument = 45
     }
 
     public enum EnumEmailLogStatus
@@ -465,6 +570,19 @@ namespace LANTAVIA.Enums
         TransportPackageLabel = 17, // Transport Package Label
         CustomerOrderPickLabels = 18, // Customer Order Pick Labels
         PalletLabelByPackageNumber = 19, // Print Pallet Label that is generated by Packages
+        // Names the callers use for the members above.
+        ThirdPartyInvoice = CustOrdDocumentStorageThirdPartyInvoice,
+        PackageLabel = TransportPackageLabel, StockOrderReceiptLabel = StockOrderReceiptLabels,
+        DocumentStorage_ThirdPartyInvoice = CustOrdDocumentStorageThirdPartyInvoice,
+        CustomerOrderLabels = CustomerOrderPickLabels,
+        // Members the callers use that the list above did not hold.
+        CustomerOrder_ConsignmentLabel = 20, SalesOrder = 21, PackageSerial = 22,
+        ConsignmentItem = 23, ReturnsNote = 24, DespatchDocket = 25, BulkCustomerLabel = 26,
+        GoodsIn = 27, JobSheet = 28, BuildJobSheet = 29, JobSheetInvoice = 30, Package = 31,
+        StockOrderReceipts = 32,
+        // Names the callers use for the members above.
+        CustomerOrderLabel = CustomerOrderPickLabels, EnterpriseEPG = CustomerOrderEPGDocuments,
+        CustomerOrderDeclarationDG = CustomerOrderDGDeclaration
     }
 
     /// <summary>
@@ -492,7 +610,9 @@ namespace LANTAVIA.Enums
         ReturnDefault = DefaultValue, Integer = DefaultValue, tString = DefaultValue,
         ReturnValue = DefaultValue, modTable = DefaultValue, modTableRecord = DefaultValue,
         // clsImport.12 tests DatasetIsEmpty results against these three, so they carry TrueFalseErrorType's numbers (_Error, _False, _True).
-        Error = -1, Success = 0, NoRecordsFound = DefaultValue
+        Error = -1, Success = 0, NoRecordsFound = DefaultValue,
+        // Names the callers use for the members above.
+        eRet_ID = DefaultValue, RV_ID = DefaultValue
     }
 
     /// <summary>
@@ -505,6 +625,11 @@ namespace LANTAVIA.Enums
         SearchAlsoForZero = 2, //Also for Zero
         SearchAlways = 3, //Always
         SearchMultipleValuesAlways = 4, //Always Handle mulitple values
+        // Members the callers use that the list above did not hold.
+        SearchSetting_CriteriaNotSet = 5, CannotExist = 6, DISABLED = 7, MustExist = 8,
+        AllowNonSpecific = 9, SearchByIDOne = 10, IgnoreSearch = 11,
+        SearchSetting_SearchForNotTypedOrDefault = 12, SearchSetting_SearchForAllTypes = 13,
+        TransmittedFromDocument = 14, MUST_FIND = 15
     }
 
     /// <summary>
@@ -522,7 +647,9 @@ namespace LANTAVIA.Enums
     {
         NewEntry = 1,
         Overdue = 2,
-        Closed = 3
+        Closed = 3,
+        // Members the callers use that the list above did not hold.
+        Issue = 4, Quote = 5, CreditLogged = 6, Reminder = 7
     }
 
     public enum EnumTransferType
@@ -704,7 +831,11 @@ namespace LANTAVIA.Enums
         eDepot = DEPOT, enumWarehouse = WAREHOUSE, eWebUser = WEBUSER, Putaway = PUT_AWAY,
         // Names the callers use for the members above.
         Customer = DEBTOR, Client = DEBTOR, emlref_Debtor = DEBTOR, WebUsers = WEBUSER,
-        DepotID = DEPOT, SupplierSenderReceiver = SENDERRECEIVER
+        DepotID = DEPOT, SupplierSenderReceiver = SENDERRECEIVER,
+        // Names the callers use for the members above.
+        Consignment_Receiver = CONSIGNMENT, DebtorProfile = DEBTOR,
+        // Members the callers use that the list above did not hold.
+        None = 0, SiteDetails = 24, _3FStockOrderQA = 25
     }
 
     /// <summary>
@@ -757,6 +888,8 @@ namespace LANTAVIA.Enums
         NumField13 = 42,
         NumField14 = 43,
         NumField15 = 44,
+        // Results clsPickFaceReplenishment reports (not column names).
+        Error = 45, Partial = 46, Complete = 47
     }
 
     /// <summary>
@@ -810,7 +943,29 @@ namespace LANTAVIA.Enums
         TextField2 = 16,
         TextField3 = 17,
         TextField4 = 18,
-        TextField5 = 19
+        TextField5 = 19,
+        // Names the callers use for the members above.
+        Parm_Description = Description, DateField1 = Description,
+        AbsoluteMatchDescription = Description, FlagText = Description, SBT_NAME = ID,
+        SP_SORTBYTYPE_DESCRIPTION = Description, Association = Code, None = ID,
+        ParamDesc_Field = Description, Sequence = ID, SPST_Default = ID, ParamValue = Code,
+        ParameterValueID_ASC = ID, eSortInteger = ID, SortByNumber = ID, Sort_Numeric = ID,
+        Text = Description, Value = ID, eSearchByType = ID, SortByIDNum = ID, eOrderBy = ID,
+        SortOrder = ID, ParamCode = Code, SortName = Description, Category = Code, SortBy_Value = ID,
+        ReferenceNo = ID, Sort_Order = ID, LocationID = Code, eSubModule = ID, SortCode = Code,
+        Sort_ByID = ID, Parm_Numfield_1 = NumField1, Parm_Code = Code, MasterCode = Code,
+        prmDescription = ID, Code1 = ID, AbsoluteMatchCode = Code, OrderCodeNParamValue = Code,
+        IntCode = NumField1, ByText = Code, ByTypeOther = ID, ByID = ID, HiddenValue = TextField1,
+        ParaCode = Description, ListOrder = ID, eCODE = Code, FixedValue = ID,
+        SORT_STRING_PARAMVALUE = NumField1, SORT_STRING_PARAMDESCRIPTION = Description,
+        Sort_ByTextField1 = TextField1, Parm_ID = ID, structorder = ID, ParamNum_Field = ID,
+        ParamID_Field = Code, eSearchByCode = Description, eSearchByID = Code, ChlHandlerPolicy = ID,
+        SortByCode = ID, DisplayOrder = ID, ValueField = Code, SortByDescription = ID,
+        SPST_ENUMVAR = ID, SPT_DESCBYNAME = Description, sb_Default = ID, eSortText = Description,
+        ParentID = ID, Paramater_Value_TEXTFIELD3 = TextField3,
+        Paramater_Value_DESCRIPTION = Description, Default = TextField1, Value_ = NumField1,
+        SPST_None = Description, Both = NumField1, TranslatedValue = Description, sortNone = ID,
+        TRANSTYPE = ID, SortByID = NumField1, enumNone = ID
     }
 
     /// <summary>
@@ -836,7 +991,36 @@ namespace LANTAVIA.Enums
         Numfield7 = 16,
         Numfield8 = 17,
         Numfield9 = 18,
-        Numfield10 = 19
+        Numfield10 = 19,
+        // Names the callers use for the members above.
+        Exact = Code_EqualTo, Parameter_Code = NumField1, Text = Code_EqualTo,
+        FlagText = Code_EqualTo, SPT_RECORD = NumField1, Parm_Code = ID,
+        Parm_Description = Code_EqualTo, SimpleSearch = Code_EqualTo,
+        AbsoluteMatchCode = Code_EqualTo, ePARAM_NAME = Code_EqualTo, Value = NumField1,
+        SearchParam_Types_Code = Code_EqualTo, ParamDesc_Field = Code_EqualTo,
+        SP_COMPARISONTYPE_EQUAL = Code_EqualTo, SPT_IntField1 = NumField1, Integer_Type = NumField1,
+        Financials = NumField1, TaxSimpleType = NumField1, Ext_Equal = NumField1,
+        ExactText = Code_EqualTo, eEquals = NumField1, AbsoluteMatchID = ID,
+        ParamCodeParamDesc = NumField1, Name = Code_EqualTo, Code = Code_EqualTo, XML = NumField1,
+        eSearchBy_Type = NumField1, type_Num1Field = NumField1, ExactMatch = Code_EqualTo,
+        Prompt = NumField1, eSubModule = NumField1, Numeric = NumField1,
+        SEARCHPARAM_STRING = Code_EqualTo, RecordLock = NumField1, Exclusively = Code_EqualTo,
+        ByParamValue = NumField1, eSearchBy_ID = ID, Contains = Code_EqualTo,
+        SP_COMPARISONTYPE_ID = ID, SPT_PARAMVAR = NumField1, ID_CODE_FIELDS = ID, Code_1 = NumField1,
+        Keyword = Code_EqualTo, ParamText = Code_EqualTo, Details = Code_EqualTo,
+        STRING = Code_EqualTo, Search_By_Code = ID, Digit = ID, SearchCriteria = NumField1,
+        ComboList = ID, AllTypes = NumField1,
+        ByTypeOther_CompanyCarrierFarmVesselAgentID_Text = NumField1, Failsafe = Description,
+        eParaCode = ID, SearchParam_List = NumField1, eExact = ID, FmsInvoiceType = NumField1,
+        Parm_Numfield_1 = NumField1, structID = ID, ParamNum_Field = NumField1,
+        CodeEqual = Code_EqualTo, NameEqual = Description, eSearchBy_Code = Code_EqualTo,
+        pConst_ = Code_EqualTo, enumID = NumField1, CustomCode = NumField1, ByValue = NumField1,
+        GroupNumber = NumField1, prmDescription = Description, prmSearchField2 = Code_EqualTo,
+        SPT_STRING = Code_EqualTo, st_Action = NumField1, Parameter = NumField1, AnyID = NumField1,
+        Combo = Code_EqualTo, SPT_PartName = Code_EqualTo, Translation = Code_EqualTo,
+        RecordLockTypes = NumField1, Param_Special = NumField1, Key = NumField1,
+        ParamType = NumField1, eTextField1 = Code_EqualTo, Lookup = NumField1, Access = NumField1,
+        enumParamId = NumField1
     }
 
     public enum SearchUserGroup_FunctionGroup_Types
@@ -930,6 +1114,10 @@ namespace LANTAVIA.Enums
 
         [System.ComponentModel.Description("Class")]
         Class = 1,
+        // Names the callers use for the members above.
+        SyncClass = Class, ParamClass = Param,
+        // Members the callers use that the list above did not hold.
+        Database = 2
     }
 
     /// <summary>
@@ -981,6 +1169,8 @@ namespace LANTAVIA.Enums
     {
         Telephone = 0,
         Fax = 1,
+        // Names the callers use for the members above.
+        Phone = Telephone, Facsimile = Fax
     }
 
     /// <summary>
@@ -1213,6 +1403,12 @@ namespace LANTAVIA.Enums
         Purchasing = 10,
         RepairsAndMaint = 11,
         Finance = 12,
+        // Names the callers use for the members above.
+        WareHousing = WarehousingOnly,
+        // Members the callers use that the list above did not hold.
+        LANTAVIA_Admin = 13, Administration = 14, Accounts = 15, InvoiceToCash = 16, MRP = 17,
+        Point_Of_Sale = 18, Other_FO = 19, Bookstore = 20, Service = 21, Distribution = 22,
+        Standard = 23
     }
 
     public enum eDepreciationMethod
@@ -1259,6 +1455,11 @@ namespace LANTAVIA.Enums
         SalesOrderCarrierLabels = 18,
         EventScanningPhoto = 19,
         ConsignmentLabel = 20,
+        // Names the callers use for the members above.
+        DocumentStorage_CustOrder = DocumentStorage,
+        // Members the callers use that the list above did not hold.
+        ThirdPartyInvoiceDocument = 21, Invoices = 22, WORK_FOLDER = 23, INVOICE_TEMPLATES = 24,
+        Documents = 25, SUPPORT_NOTE_DOCUMENT = 26
     }
 
     /// <summary>
@@ -1368,7 +1569,15 @@ namespace LANTAVIA.Enums
         IncludePreviewUpdatePerUnit = 0x0000000000008000,
         IncludePreviewUpdateMinimum = 0x0000000000010000,
         // Names the callers use for the members above.
-        HideMinimum = HideMinimumValue
+        HideMinimum = HideMinimumValue,
+        // Members the callers use that the list above did not hold.
+        General_Price = 1, Basic_Grid = 2, DisplayCommunications = 4, TableCodes = 8,
+        PreviewFIXEDVALUE = 131072, PreviewPerUnit = 262144, PreviewMinimum = 524288,
+        HiddenFields = 1048576, NoSort = 2097152, TableNames = 4194304, StandardFieldTotal = 8388608,
+        StandardFieldUnitPrice = 16777216, StandardFieldRetailFrom = 33554432,
+        StandardFieldRetailTo = 67108864, StandardFieldMultiplier = 134217728,
+        StandardFieldMinimumValue = 268435456, egcPricing = 536870912, egcProductGroup = 1073741824,
+        egcRetiredRows = 2147483648, PreviewUnitValue = 4294967296, PreviewMinValue = 8589934592
     }
 
     /// <summary>
@@ -1389,7 +1598,9 @@ namespace LANTAVIA.Enums
         InnerJoin = 1,
         None = 2,
         // Names the callers use for the members above.
-        OuterJoin = LeftJoin
+        OuterJoin = LeftJoin,
+        // Members the callers use that the list above did not hold.
+        ViewBase = 3
     }
     /// <summary>
     /// Same members and values as EnumMatchingType.
@@ -1423,6 +1634,9 @@ namespace LANTAVIA.Enums
         PNDForm2a = 5,
         PNDForm3a = 6,
         PNDForm53 = 7,
+        // Names the callers use for the members above.
+        ภงด_1ก = PNDForm1a, ภงด_1ก_Expatration = PNDForm1aEx, ภงด_2 = PNDForm2, ภงด_3 = PNDForm3,
+        ภงด_2ก = PNDForm2a, ภงด_3ก = PNDForm3a, ภงด_53 = PNDForm53
     }
 
     /// <summary>
@@ -1453,7 +1667,9 @@ namespace LANTAVIA.Enums
         POS_TreeList = 10,
         // Names the callers use for the members above.
         POSProduct = POS_Product, POSTreeList = POS_TreeList, POSTextbox = POS_Textbox,
-        PosFunction = POS_Function
+        PosFunction = POS_Function,
+        // Names the callers use for the members above.
+        Label = POS_Label, GRID = POS_Grid, Image = POS_Image
     }
 
     /// <summary>
@@ -1464,7 +1680,11 @@ namespace LANTAVIA.Enums
         NoChange = 0,
         Insert = 1,
         Update = 2,
-        Delete = 3
+        Delete = 3,
+        // Names the callers use for the members above.
+        Added = Insert, Modified = Update, Deleted = Delete, Unchanged = NoChange,
+        // Members the callers use that the list above did not hold.
+        Parsed = 4
     }
 
     /// <summary>
@@ -1484,6 +1704,11 @@ namespace LANTAVIA.Enums
         ItemWeightBreak = 3,
         CubicBased = 4,
         DeadWeightOnly = 5,
+        // Names the callers use for the members above.
+        BY_WEIGHT_BREAK = ItemWeightBreak,
+        // Members the callers use that the list above did not hold.
+        QtyRate = 6, Cost = 7, SIMPLE_CUBIC = 8, TotalItemWeightBreak = 9, Volume = 10,
+        BY_WEIGHT = 11, NONE = 0, SIMPLE_CHARGE = 12
     }
 
     public enum eProductCostType
@@ -1535,6 +1760,8 @@ namespace LANTAVIA.Enums
         Unknown = 0,
         FixedByConsignment = 1,
         OppositeToConsignment = 2,
-        AnyDirection = 3
+        AnyDirection = 3,
+        // Members the callers use that the list above did not hold.
+        FromTable = 4, SearchOnly = 5, AsTyped = 6
     }
 }

@@ -20,6 +20,10 @@ namespace LANTAVIA.Enums
         QAPhoto = 13,
         StockOrderPhoto = 14,
         EventScanningPhoto = 15,
-        MenuIcon = 16
+        MenuIcon = 16,
+        // Names the callers use for the members above.
+        enumWarehouse = Warehouse,
+        // Members the callers use that the list above did not hold.
+        POP = 17, ConsignmentBarcodeImage = 18, PNG = 19
     }
 }

@@ -10,6 +10,10 @@ namespace LANTAVIA.Enums
         Jpeg = 3,
         Bmp = 4,
         Png = 5,
-        PDF = 6
+        PDF = 6,
+        // Names the callers use for the members above.
+        JPG = Jpeg, TIF = Tiff,
+        // Members the callers use that the list above did not hold.
+        NONE = 0
     }
 }

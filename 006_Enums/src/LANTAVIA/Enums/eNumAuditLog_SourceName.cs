@@ -211,6 +211,13 @@ namespace LANTAVIA.Enums
         // Names the callers use for the members above.
         Stock_Order = StockOrder, eCustomerOrder = Customer_Order,
         // Names the callers use for the members above.
-        frmUser = User
+        frmUser = User,
+        // Names the callers use for the members above.
+        cls_DocumentStorage = DocumentStorage, clsStockOrder = Stock_Order,
+        TMS_Consignment = Consignment, seCustomerOrder = eCustomerOrder,
+        clsCreditorJournal = Creditor_Journals, ASN_DEBTOR_JOURNAL_REVERSE = Debtor_Journal_Reverse,
+        ASN_DEBTOR_JOURNAL = Debtor_Journal,
+        // Members the callers use that the list above did not hold.
+        clsStockOrderReceipt = 115, BackendOrder = 116, FMS_Journal_Header = 117
     }
 }

@@ -4,7 +4,7 @@ namespace LANTAVIA.Enums
 {
     /// <summary>
     /// Every member has an explicit number, so reordering the lines keeps each value. A new member
-    /// needs an unused number; the highest in use is 278.
+    /// needs an unused number; the highest in use is 284.
     /// </summary>
     public enum eRecordLockType
     {
@@ -300,6 +300,16 @@ namespace LANTAVIA.Enums
         WebImportTemplate = 278,
         // Names the callers use for the members above.
         eSALES_ORDER = SalesOrder, Debtor_Journal = DebtorJournal,
-        Creditor_Journal = CreditorJournal
+        Creditor_Journal = CreditorJournal,
+        // Names the callers use for the members above.
+        clsTMS_Manifest = Manifest, FMS_CreditorJournal = Creditor_Journal,
+        Debtors_Invoices = DebtorInvoice, Cashbook_CashReceipt = CashReceipt,
+        Cashbook_CreditorPayment = CreditorPayment, Creditors_Invoices = CreditorInvoice,
+        Creditors_Debit_Note = CreditorCreditNote, ct_FMS_PromptPayment = PromptPayment,
+        // Members the callers use that the list above did not hold.
+        FMS_JournalHeader = 279, CNID = 280, Cashbook_Imports = 281, Reconciliation = 282,
+        MELNEREXReports = 283,
+        // Members the callers use that the list above did not hold.
+        ManifestFleet = 284
     }
 }

@@ -7,6 +7,8 @@ namespace LANTAVIA.Enums
     public enum eSearchFCMTxnType
     {
         Debtor_Invoice_Txn = 1,
-        FCM_Register_Lines = 2
+        FCM_Register_Lines = 2,
+        // Members the callers use that the list above did not hold.
+        SearchByInvoiceTxn = 3, LoadFromHire = 4
     }
 }

@@ -12,6 +12,8 @@ namespace LANTAVIA.Enums
         FirstDayOfNextMonth = 10,
         // Names the callers use for the members above.
         Exact_Day = Undefined, NA = Undefined, Last_Days = LastDay, Only_Specified_Day = Skip,
-        Last_Days_Exclude_Last_Day = SecondLastDay
+        Last_Days_Exclude_Last_Day = SecondLastDay,
+        // Members the callers use that the list above did not hold.
+        First_Days = 11
     }
 }

@@ -26,6 +26,10 @@ namespace LANTAVIA.Enums
         Day_Of_Month = DayOfMonth,
         // Names the callers use for the members above.
         SecondsInterval = IntervalSeconds, None = Undefined, Weekly = DayOfWeek,
-        DayOfMonthNamed = NamedDayOfMonth
+        DayOfMonthNamed = NamedDayOfMonth,
+        // Members the callers use that the list above did not hold.
+        Enumerated_Days = 14, Weekly_From_Last_Completion = 15, IntervalTimes = 16,
+        MinutesInterval = 17, HoursInterval = 18, Daily = 19, Monthly = 20, Yearly = 21,
+        WeekOfMonth = 22, Once = 23
     }
 }

@@ -131,5 +131,7 @@ namespace LANTAVIA.Enums
         /// The numbers 143 and 144 are skipped.
         /// </summary>
         LANTAVIA_XLExpressConsignmentExport = 145,
+        // Members the callers use that the list above did not hold.
+        Tist_BuildMELNEREXReportExcelbE = 146, MonthEndJournal = 147
     }
 }

@@ -10,6 +10,8 @@ namespace LANTAVIA.Enums
         BOTH = 3,
         // Names the callers use for the members above.
         CheckForValidID = NOTEXIST, Unmatched = NOTEXIST, ValAdvText_NotNull = EMPTY,
-        AllInvalid = BOTH
+        AllInvalid = BOTH,
+        // Members the callers use that the list above did not hold.
+        Invalid = 4
     }
 }

@@ -8,6 +8,8 @@ namespace LANTAVIA.Enums
         EMPTY = 1,
         NOTEMPTY = 2,
         // Names the callers use for the members above.
-        strTextNotEmpty = NOTEMPTY, MustEmpty = EMPTY
+        strTextNotEmpty = NOTEMPTY, MustEmpty = EMPTY,
+        // Members the callers use that the list above did not hold.
+        Invalid = 3, EnhancedInvalid = 4, enValTSpecial = 5
     }
 }

@@ -7,5 +7,7 @@ namespace LANTAVIA.Enums
     {
         VALLATRO = 1,
         TMS = 2,
+        // Members the callers use that the list above did not hold.
+        Delivery = 3, AllDefinedUnavailableDates = 4
     }
 }

@@ -12,6 +12,8 @@ namespace LANTAVIA.Enums
         /// <summary>
         /// The compare will be generated from a value list
         /// </summary>
-        List
+        List,
+        // Members the callers use that the list above did not hold.
+        Criteria = 2, Feedback = 3
     }
 }

@@ -21,6 +21,8 @@ namespace LANTAVIA.Enums
         /// </summary>
         EXACT_OTHERWISE_LIKE = 11,          // a = value OR a like '%value%'
         REVERSE_CONTAINS = 12,              // 'value' like '%' + a + '%'
-        REVERSE_BEGIN_WITH = 13               // 'value' like a + '%'
+        REVERSE_BEGIN_WITH = 13, // 'value' like a + '%'
+        // Members the callers use that the list above did not hold.
+        aNULL = 14
     }
 }

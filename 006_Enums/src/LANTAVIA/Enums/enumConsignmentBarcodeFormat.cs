@@ -10,6 +10,8 @@ namespace LANTAVIA.Enums
         tollipec = 2,
         tollpriority = 3,
         // Names the callers use for the members above.
-        AusPost = eParcel, IPEC = tollipec
+        AusPost = eParcel, IPEC = tollipec,
+        // Members the callers use that the list above did not hold.
+        Toll = 4, TNT = 5, Normal = 6
     }
 }

@@ -19,6 +19,8 @@ namespace LANTAVIA.Enums
         /// </summary>
         Description,
         // Names the callers use for the members above.
-        TextCode1 = Code, TextDescription2 = Description
+        TextCode1 = Code, TextDescription2 = Description,
+        // Members the callers use that the list above did not hold.
+        NotSpecified = 3
     }
 }

@@ -9,6 +9,11 @@ namespace LANTAVIA.Enums
         ValueIsMapped = 1,
         ValueIsMatched = 2,
         ValueDirect = 3,                // A value per row was allowed from the import file instead of a consumption bind
-        ValueNoMatch = 9
+        ValueNoMatch = 9,
+        // Names the callers use for the members above.
+        None = Unknown,
+        // Members the callers use that the list above did not hold.
+        MapRequired = 10, MapAssigned = 11, StillNeedsMatching = 12, MatchFound = 13,
+        AlreadyHasId = 14
     }
 }

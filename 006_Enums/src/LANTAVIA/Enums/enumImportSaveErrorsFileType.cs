@@ -7,6 +7,8 @@ namespace LANTAVIA.Enums
     {
         Unknown = 0,
         CSVForExcelOnly = 1,
-        FlatText = 2                // Stuff it into a csv - this typically does not cater for multiple lines in a single cell
+        FlatText = 2, // Stuff it into a csv - this typically does not cater for multiple lines in a single cell
+        // Members the callers use that the list above did not hold.
+        CSV_RFC4180 = 3, CSV_Simple = 4
     }
 }

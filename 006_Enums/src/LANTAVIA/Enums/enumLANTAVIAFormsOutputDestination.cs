@@ -24,6 +24,12 @@ namespace LANTAVIA.Enums
         Stream_PDF = SaveToPDF, eDirectPrinter = DirectToPrinter, iXPrinter = DirectToPrinter,
         cLANTAVIAFormsOutputDestination_PrintPreview = PreviewWindow,
         eStandardOutput = PreviewWindow, Stream_HTML = SaveToHTML, ImageStream = SaveToImageFormat,
-        None = Unknown
+        None = Unknown,
+        // Members the callers use that the list above did not hold.
+        Stream = 16, File = 32, SetByLANTAVIAFormSystem = 64, Default = 128,
+        Stream_OutputStream = 256, memoryStream = 512, eStream = Stream, Attachment = 4096,
+        ExportStream = 8192, ToMemoryStream = 16384, ByteArray = 32768,
+        // Names the callers use for the members above.
+        EmailAttachment = Attachment
     }
 }

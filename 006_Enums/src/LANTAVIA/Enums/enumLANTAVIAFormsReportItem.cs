@@ -122,7 +122,35 @@ namespace LANTAVIA.Enums
         // Names the callers use for the members above.
         ManifestLoadPlanLineHaul = Manifest_LoadPlan_LineHaul, Driver_Manifest = DriverManifest,
         ConsignmentLabel = Consignment_Label, TMSInvoiceSummary = TMS_InvoiceSummary,
-        WMSInvoice = WMS_Invoice, TMSCreditNote = TMS_CreditNote, WMSCreditNote = WMS_CreditNote
+        WMSInvoice = WMS_Invoice, TMSCreditNote = TMS_CreditNote, WMSCreditNote = WMS_CreditNote,
+        // Names the callers use for the members above.
+        None = Unknown, PickSlip = Manifest_PickSlip, Manifest = Manifest_Line_Haul,
+        DebtorInvoice = Fin_DebtorManualInvoice, ConsignmentLabels = Consignment_Label,
+        Predelivery = PreDeliveryConfirmation, Warehouse_Invoice = WMS_Invoice,
+        Warehouse_Invoice_Summary = WMS_InvoiceSummary, WebConsignmentNote = WebConsignment,
+        ManifestPickList = Manifest_PickSlip, DebtorCreditNote = Fin_DebtorManualCreditNote,
+        dlgSalesOrder = SalesOrder, JobSheet = ConsignmentJobSheet,
+        ManifestLoadPlanGoodsOut = Manifest_LoadPlan_Local, ManifestGoodsOut = Manifest_Local,
+        ConsignmentPreDeliveryConfirmation = PreDeliveryConfirmation,
+        rptTMSConsignmentQuote = Consignment_Quote, PredeliveryHTML = PreDeliveryConf_HTML,
+        DebtorStatement = Fin_DebtorStatement, BulkPickSlip = WMS_BulkPickSlip,
+        BulkDespatchDocket = WMS_BulkPickDespatchDocket, POD = TMS_POD,
+        // Members the callers use that the list above did not hold.
+        CONSIGNMENTEPODPDFREPORT = 8019, CONSIGNMENTPOPREPORT = 8020, eBarcodeScanLog = 8021,
+        ConsignmentNote = 8022, DespatchNote = 8023, Master_Label = 8024, CONSIGNMENTREPORT = 8025,
+        CONSIGNMENTREPORTLABEL = 8026, ReportStockOrder = 8027,
+        Invoice_with_Customers_Services = 8028, WebConsignmentNoteA4 = 8029, TMSInvoice = 8030,
+        ManifestSummary = 8031, ManifestDetail = 8032, ManifestDriverSheet = 8033, Quotation = 8034,
+        reiCustomerOrder = 8035, dlgReturnsNote = 8036, CustomerOrder = 8037, BT_JobSheet = 8038,
+        JobSheetInvoice = 8039, rptPOD_Image = 8040, Schedule2013 = 8041, CMRNormal = 8042,
+        Invoice_EPOD = 8043, Invoice_Meridian = 8044, CreditNote = 8045, StandardInvoice = 8046,
+        CustomerOrderLabel = 8047, WebUploadThirdPartyInvoice = 8048,
+        PURCHASE_ORDER_RECEIPT_FORMAT = 8049, CMR_Label = 8050, DebtorServiceInvoice = 8051,
+        DebtorServiceCreditNote = 8052, WebConsignmentLabel = 8053,
+        LANTAVIA_FORM_CUSTOMER_ORDER_PICK_SLIP = 8054, ManifestReconsile = 8055,
+        TMSConsignmentDespatch = 8056, TMSConsignmentPreDeliveryConfirmationReceipt = 8057,
+        clsEmail_Invoice_ConsignmentListing = 8058, clsEmail_Invoice_WMSAttachment = 8059,
+        clsInvoice_SummaryStatement = 8060
     }
     //---END LAGACY ---------------------------------------------------------------------------------------
 }

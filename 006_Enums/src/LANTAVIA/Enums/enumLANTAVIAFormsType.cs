@@ -8,6 +8,8 @@ namespace LANTAVIA.Enums
         Unknown = 0,
         CustomisedByClient = 1,     // We don't offer this
         lantaviaDefault = 10,
-        lantaviaClientSpecific = 11
+        lantaviaClientSpecific = 11,
+        // Members the callers use that the list above did not hold.
+        Standard = 12, eConsignment_pdf = 13, User = 14
     }
 }

@@ -10,6 +10,8 @@ namespace LANTAVIA.Enums
         ClientDataWizardForm = 11,
         ClientDashboard = 20,
         // A group of web menu items.
-        WebGroup = 30
+        WebGroup = 30,
+        // Members the callers use that the list above did not hold.
+        Report = 31
     }
 }

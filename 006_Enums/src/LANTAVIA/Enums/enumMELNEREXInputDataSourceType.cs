@@ -10,6 +10,11 @@ namespace LANTAVIA.Enums
         SQLStoredProcedure = 2,
         DevExpressQueryBuilder = 3,
         MELNEREXBuilder = 10,    // ie the dynamic MELNEREX created components  
-        MELNEREXReport = 11      // ie the dynamic MELNEREX created reports
+        MELNEREXReport = 11, // ie the dynamic MELNEREX created reports
+        // Names the callers use for the members above.
+        MELNEREX_BUILDER_QUERY = MELNEREXBuilder, MELNEREX_REPORT_QUERY = MELNEREXReport,
+        PROCEDURE = SQLStoredProcedure,
+        // Members the callers use that the list above did not hold.
+        TABLE = 12
     }
 }

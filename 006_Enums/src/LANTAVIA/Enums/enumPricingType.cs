@@ -28,5 +28,7 @@ public enum enumPricingType
     WMS_Costing                  = 101,
     IMS_Costing                  = 102,
     // Names the callers use for the members above.
-    Micro_LabTestPricing = MicroLabTestPricing
+    Micro_LabTestPricing = MicroLabTestPricing,
+    // Members the callers use that the list above did not hold.
+    Selling = 103, Costing = 104, Costing_Extended = 105
 }

@@ -20,5 +20,7 @@ public enum enumSQLDataType
     // Names the callers use for the members above.
     VarChar = nVarChar, Text = nText, Decimal = decimalNumber, DECIMAL_ = decimalNumber,
     Image = Binary, BinaryBlob = Binary, TextVariable = nVarChar, IntegerNumber = Int,
-    YesNoBit = bit, ObjectID = bigInt, ObjectString = nVarChar, Text255 = nVarChar
+    YesNoBit = bit, ObjectID = bigInt, ObjectString = nVarChar, Text255 = nVarChar,
+    // Members the callers use that the list above did not hold.
+    AutoLookupField = 10
 }

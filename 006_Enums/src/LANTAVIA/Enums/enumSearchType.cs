@@ -42,5 +42,19 @@ public enum enumSearchType
     NotEmpty        = 301,
     IsOneOf         = 302,
     NotIsOneOf      = 303,
+    // Names the callers use for the members above.
+    NumberRangeIsBetween = Between, NumberRangeIsNotBetween = NotBetween,
+    DateRangeIsBetween = Between, DateRangeIsNotBetween = NotBetween, DateIsToday = Today,
+    DateIsYesterday = Yesterday, DateIsTomorrow = Tomorrow, DateIsLastMonth = LastMonth,
+    DateIsLastYear = LastYear, TextContains = Contains, TextContainsNot = NotContains,
+    TextEquals = ExactMatch, TextEqualsNot = NotExactMatch, TextStartsWith = StartsWith,
+    TextEndsWith = EndsWith, NumberEquals = Equal, NumberEqualsNot = NotEqual,
+    NumberIsGreaterThan = Greater, NumberIsGreaterOrEqual = GreaterOrEqual,
+    NumberIsLessThan = Less, NumberIsLessOrEqual = LessOrEqual,
+    // Members the callers use that the list above did not hold.
+    DateIsIn = 304, DateIsNotIn = 305, TextIsNull = 306, TextNotNull = 307, TextIsIn = 308,
+    NumberIsNull = 309, NumberNotNull = 310, DateIsThisMonth = 311, DateIsLastWeek = 312,
+    DateIsThisYear = 313, DateIsNull = 314, DateNotNull = 315, TextIsNotIn = 316,
+    NumberIsIn = 317, NumberIsNotIn = 318
 
 }

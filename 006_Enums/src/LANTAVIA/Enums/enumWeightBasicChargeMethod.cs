@@ -13,5 +13,7 @@ public enum enumWeightBasicChargeMethod
     PerConsignment = AtConsignmentLevel, PerConsignmentLine = ChargedPerLine,
     PerChargeableProduct = ChargedPerProduct, None_1 = AtConsignmentLevel,
     Use_Num_Weight_Based_Products_2 = ChargedPerProduct,
-    UseNumberOfWeightBasedLines_3 = ChargedPerLine
+    UseNumberOfWeightBasedLines_3 = ChargedPerLine,
+    // Members the callers use that the list above did not hold.
+    ENTER_WEIGHT_BASIC_CHARGE = 4
 }

@@ -1,0 +1,18 @@
+''' <summary>
+''' The built-in manifest (transport) costing module that clsDynamicPricing.GetDynamicCosting_Manifest builds when no pricing library supplies a TRANSPORT_COSTING type. clsCostingInstance keeps one and hands it the caller's connection.
+''' </summary>
+Public Class Transport_Costing
+
+    Private _typConnection As IConnectionVars
+
+    Public WriteOnly Property Connection() As IConnectionVars
+        Set(ByVal value As IConnectionVars)
+            _typConnection = value
+        End Set
+    End Property
+
+    Public Sub New(ByVal typConnection As IConnectionVars)
+        _typConnection = typConnection
+    End Sub
+
+End Class

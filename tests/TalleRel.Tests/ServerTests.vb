@@ -1,0 +1,170 @@
+Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Text
+Imports LANTAVIA.Entities
+Imports TalleRel
+Imports Xunit
+
+''' <summary>
+''' The server (003) as clsService starts it, on the settings file the configuration tool writes
+''' (IniFile) and the database stand-in: the refused licence check, and behind it the web host,
+''' the user control server, the server queue and the installer.
+''' </summary>
+Public Class ServerTests
+    Private Const cServerName As String = "TALLEREL-TEST"
+    Private Const cWebPort As Integer = 5181
+    Private Const cUserControlPort As Integer = 5182
+    Private Shared _bPrepared As Boolean = False
+
+    ''' <summary>
+    ''' Once: work in the test folder, write Server.dat (one database, this machine) and run the
+    ''' program's Initialise as Main does.
+    ''' </summary>
+    Public Sub New()
+        If _bPrepared Then Return
+        Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
+        For Each sFile As String In {"Log.dat", "LANTAVIA.sqlite", "License.dat"}
+            If File.Exists(sFile) Then File.Delete(sFile)
+        Next
+        Dim typServerInfo As New IniFile.cls_ServerInfo With {.ServerName = cServerName, .ServerIP = "127.0.0.1", .ServerPort = cWebPort, .UserControlServerPort = cUserControlPort}
+        typServerInfo.Databases.Add(New IniFile.cls_Database With {.DatabaseCode = "MAIN", .ServerIPAddress = "127.0.0.1", .ClientIPAddress = "127.0.0.1", .DatabaseName = "LANTAVIA", .UserName = "sa", .Password = "sa"})
+        Assert.True(New IniFile.Processor(Mod_Global.gchlHandler).WriteIniFile(typServerInfo))
+        Mod_Global.Initialise()
+        _bPrepared = True
+    End Sub
+
+    Private Shared Function MainDatabase() As DBConnector.SQLServer
+        Dim dbcMain As New DBConnector.SQLServer
+        Assert.True(dbcMain.OpenConnection("127.0.0.1", 0, "LANTAVIA", "sa", "sa", ""))
+        Return dbcMain
+    End Function
+
+    Private Shared Function RowCount(ByVal sSQL As String) As Integer
+        Dim dbcMain As DBConnector.SQLServer = MainDatabase()
+        Dim iCount As Integer = dbcMain.GetDataSet(sSQL).Tables(0).Rows.Count
+        dbcMain.CloseDatabase()
+        Return iCount
+    End Function
+
+    Private Shared Function WaitFor(ByVal fnDone As Func(Of Boolean)) As Boolean
+        For iCount As Integer = 1 To 100
+            If fnDone() Then Return True
+            Threading.Thread.Sleep(200)
+        Next
+        Return False
+    End Function
+
+    <Fact>
+    Public Sub StartServerStopsAtTheRefusedLicenceAndLogsVersionAndRefusal()
+        Dim typServer As New clsServer
+        typServer.StartServer()
+
+        Assert.False(typServer.ServerStarted)
+        Assert.Equal(GetType(clsServer).Assembly.GetCustomAttributes(GetType(Reflection.AssemblyInformationalVersionAttribute), False).Cast(Of Reflection.AssemblyInformationalVersionAttribute).First.InformationalVersion,
+                     Mod_Global._Log.GetVersion())
+        Dim dtsLog As DataSet = LogSystem.clsGlobal.gdbcConnector.GetDataSet("SELECT * FROM [SystemLog] WHERE [Source] = 'IsLicenseOk'")
+        Assert.Contains("Licence check failed for server [" & cServerName & "]", dtsLog.Tables(0).Rows(0).Item("Description").ToString)
+        ' The user control server behind the check was not started.
+        Assert.Throws(Of SocketException)(Sub() Call New TcpClient("127.0.0.1", cUserControlPort).Close())
+    End Sub
+
+    Private Class ServiceUnderTest
+        Inherits clsService
+        Friend Sub StartAsServiceManagerDoes()
+            OnStart(Nothing)
+        End Sub
+        Friend Sub StopAsServiceManagerDoes()
+            OnStop()
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub WebHostStoresAPostedFileAndGivesItBack()
+        Dim svcServer As New ServiceUnderTest
+        svcServer.StartAsServiceManagerDoes()
+        Try
+            Dim apiHelper As New CommonLibrary.APIHelper
+            Dim sUrl As String = "http://127.0.0.1:" & cWebPort & "/api/DocumentStorage/"
+            ' The clients name Windows folders, ending in a backslash.
+            Dim sFolder As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "PODImages") & "\"
+            Dim typRequest As New PostFileRequest With {.Data = New cls_FileStructure With {.DirectoryFullPath = sFolder, .Filename = "POD_C100_1.png", .FileContent = {1, 2, 3, 250}}}
+
+            Assert.True(apiHelper.SaveFile(sUrl & "SaveFile", typRequest).IsSuccessStatusCode)
+
+            Dim hrmAnswer As Http.HttpResponseMessage = apiHelper.GetFile(sUrl & "GetFile", sFolder & "POD_C100_1.png")
+            Assert.True(hrmAnswer.IsSuccessStatusCode)
+            Dim typFile As cls_FileStructure = Newtonsoft.Json.JsonConvert.DeserializeObject(Of cls_FileStructure)(hrmAnswer.Content.ReadAsStringAsync.Result)
+            Assert.Equal(New Byte() {1, 2, 3, 250}, typFile.FileContent)
+            Assert.Equal("POD_C100_1.png", typFile.Filename)
+            Assert.Equal(HttpStatusCode.NotFound, apiHelper.GetFile(sUrl & "GetFile", sFolder & "POD_NONE.png").StatusCode)
+        Finally
+            svcServer.StopAsServiceManagerDoes()
+        End Try
+    End Sub
+
+    Private Shared Function Exchange(ByVal stmClient As NetworkStream, ByVal sMessage As String) As String
+        Dim bytMessage() As Byte = Encoding.UTF8.GetBytes(sMessage & Chr(4))
+        stmClient.Write(bytMessage, 0, bytMessage.Length)
+        Dim sbAnswer As New StringBuilder
+        Dim bytBuffer(1023) As Byte
+        stmClient.ReadTimeout = 20000
+        Do
+            Dim iRead As Integer = stmClient.Read(bytBuffer, 0, bytBuffer.Length)
+            If iRead = 0 Then Exit Do
+            sbAnswer.Append(Encoding.UTF8.GetString(bytBuffer, 0, iRead))
+        Loop Until sbAnswer.ToString.Contains(Chr(4))
+        Return sbAnswer.ToString.TrimEnd(Chr(4))
+    End Function
+
+    <Fact>
+    Public Sub UserControlServerLogsAUserInAndClearsTheSessionOnDisconnect()
+        Mod_Global._IniFileProcessor.LoadIniFile(Mod_Global.ServerInfo.IniFileInfo, True, False)
+        Mod_Global.ucsServer.IPAddress = Mod_Global.ServerInfo.IniFileInfo.ServerIP
+        Mod_Global.ucsServer.PortNo = Mod_Global.ServerInfo.IniFileInfo.UserControlServerPort
+        Assert.True(Mod_Global.ucsServer.StartServer())
+        Try
+            Dim sUser As String = "admin", sPassword As String = "admin", sWrong As String = "wrong"
+            Mod_Global.gEncryption.Encrypt(sUser)
+            Mod_Global.gEncryption.Encrypt(sPassword)
+            Mod_Global.gEncryption.Encrypt(sWrong)
+            Dim sSessionName As String
+            Using tcpClient As New TcpClient("127.0.0.1", cUserControlPort)
+                Dim stmClient As NetworkStream = tcpClient.GetStream()
+                Assert.Equal(CInt(Winsock.Winsock_Command.SendInvalidLogin) & Chr(29),
+                             Exchange(stmClient, CInt(Winsock.Winsock_Command.SendLoginDetails) & Chr(29) & String.Join(Chr(30), sUser, sWrong, "1.0", "PC-1", "MAIN")))
+
+                Dim aryAnswer() As String = Exchange(stmClient, CInt(Winsock.Winsock_Command.SendLoginDetails) & Chr(29) & String.Join(Chr(30), sUser, sPassword, "1.0", "PC-1", "MAIN")).Split(Chr(29))
+                Assert.Equal(CStr(CInt(Winsock.Winsock_Command.SendLoginSuccessful)), aryAnswer(0))
+                sSessionName = aryAnswer(1)
+                Assert.StartsWith(cServerName & ":", sSessionName)
+                ' The server answers first and then lists the user.
+                Assert.True(WaitFor(Function() RowCount("SELECT * FROM [LoggedInUser] WHERE [MachineName] = 'PC-1' AND [SessionName] = '" & sSessionName & "'") = 1))
+            End Using
+
+            Assert.True(WaitFor(Function() RowCount("SELECT * FROM [LoggedInUser] WHERE [SessionName] = '" & sSessionName & "'") = 0))
+        Finally
+            Mod_Global.ucsServer.StopServer()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ServerTasksProcessAQueueEntryAndRemoveIt()
+        Dim dbcMain As DBConnector.SQLServer = MainDatabase()
+        Assert.True(dbcMain.ExecSQL("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [NumberAttempts], [SuspendedFlag], [CurrentlyProcessing], [UserID]) VALUES (" &
+                                    CInt(eServerQueueReferenceType.Consignment) & ", 1, 99, GETDATE(), 0, 0, 0, 1)"))
+        dbcMain.CloseDatabase()
+
+        Assert.True(New clsServer().ProcessTalleRelTasks())
+
+        Assert.True(WaitFor(Function() RowCount("SELECT * FROM [ServerQueue]") = 0))
+    End Sub
+
+    <Fact>
+    Public Sub InstallerNamesTheServiceFromTheSettingsFile()
+        Using typInstaller As New ProjectInstaller
+            Assert.Equal(cServerName, typInstaller.ServiceInstaller1.ServiceName)
+            Assert.Equal(cServerName, typInstaller.ServiceInstaller1.DisplayName)
+        End Using
+    End Sub
+End Class
