@@ -162,7 +162,7 @@ Public Module Mod_GlobalVariables
             ' parameter's description.
             clsTestingMode.SMSReceiver = clsParamVar.GetValue(typConnection, "SYS_PREFERENCES", ReturnTypes.Code, "TEST_SMS_RECEIVER", ReturnTypes.ID, bForceReloadParam, False).Trim
             If String.IsNullOrEmpty(clsTestingMode.SMSReceiver) Then
-                clsTestingMode.SMSReceiver = (typConnection.prmParameters.GetParamID("SYS_PREFERENCES", SearchParam_Types.SEARCHPARAM_STRING, "TEST_SMS_RECEIVER", SearchParam_SortByTypes.SORT_STRING_PARAMDESCRIPTION)).Trim
+                clsTestingMode.SMSReceiver = clsParamVar.GetValue(typConnection, "SYS_PREFERENCES", ReturnTypes.Code, "TEST_SMS_RECEIVER", ReturnTypes.Description, bForceReloadParam, False).Trim
             End If
             Dim strColour As String = ""
             ' Green is used when TEST_SERVER_INFO_COLOUR is blank.

@@ -713,19 +713,19 @@ Public Class clsCRM_Notes
                 ' copied from the closed note.
                 If typNotes.RecurrenceFlag = YesNoType.Yes AndAlso typNotes.RecurrenceIntervalID > 0 Then
                     Select Case clsParamVar.GetEnum(typConnection, "INTERVAL", typNotes.RecurrenceIntervalID)
-                        Case IntervalType.Daily
+                        Case EnumIntervalType.Day
                             ' When the due date is not a valid date, the count starts from today
                             ' instead. With Daily and an interval of 3, TxnDate becomes today + 3
                             ' and NextDueDate becomes today + 6.
                             If Not gcmlFunction.ValidDate(.TxnDate) Then .TxnDate = Now.Date.AddDays(typNotes.RecurrenceInterval)
                             .NextDueDate = .TxnDate.AddDays(typNotes.RecurrenceInterval)
-                        Case IntervalType.Monthly
+                        Case EnumIntervalType.Month
                             If Not gcmlFunction.ValidDate(.TxnDate) Then .TxnDate = Now.Date.AddMonths(typNotes.RecurrenceInterval)
                             .NextDueDate = .TxnDate.AddMonths(typNotes.RecurrenceInterval)
-                        Case IntervalType.Weekly
+                        Case EnumIntervalType.Week
                             If Not gcmlFunction.ValidDate(.TxnDate) Then .TxnDate = Now.Date.AddDays(typNotes.RecurrenceInterval * 7)
                             .NextDueDate = .TxnDate.AddDays(typNotes.RecurrenceInterval * 7)
-                        Case IntervalType.Yearly
+                        Case EnumIntervalType.Year
                             If Not gcmlFunction.ValidDate(.TxnDate) Then .TxnDate = Now.Date.AddYears(typNotes.RecurrenceInterval)
                             .NextDueDate = .TxnDate.AddYears(typNotes.RecurrenceInterval)
                         ' For an unrecognised interval, the method returns the unfilled object

@@ -399,6 +399,73 @@ Partial Public Class clsConsignment
     End Function
 
     ''' <summary>
+    ''' Saves an existing consignment: its addresses, the TMS_Consignment row, lines, extra charges,
+    ''' costs and revenue lines. bReprice prices it first. With bUseTransaction the caller owns the
+    ''' open transaction; otherwise this method begins, commits or rolls back its own, and retries
+    ''' on a deadlock as InsertConsignment does.
+    ''' </summary>
+    Public Shared Function UpdateConsignment(ByVal typConsignment As LANTAVIA.Entities.cls_TMS_Consignment,
+                                             ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars,
+                                             Optional ByVal bUseTransaction As Boolean = False,
+                                             Optional ByVal iRetryNumber As Integer = 0,
+                                             Optional ByVal bReprice As Boolean = False) As Boolean
+        Dim bIsOK As Boolean = False
+        Try
+            If typConsignment Is Nothing OrElse typConsignment.ID <= 0 Then Return False
+
+            If bReprice Then DirectCast(New clsConsignmentPricing(typConnection), IConsignmentPricingInterface).Calculate(typConsignment)
+
+            If Not bUseTransaction Then typConnection.dbcConnector.BeginTransaction()
+
+            With typConsignment
+                .SenderAddressID = clsAddress.SaveAddress(.SenderAddress, typConnection)
+                bIsOK = .SenderAddressID > -1
+                If bIsOK Then
+                    .ReceiverAddressID = clsAddress.SaveAddress(.ReceiverAddress, typConnection)
+                    bIsOK = .ReceiverAddressID > -1
+                End If
+                If bIsOK Then bIsOK = clsCommonFunctions.CheckFieldLength(typConsignment, "TMS_Consignment", typConnection)
+                If bIsOK Then bIsOK = typConnection.dbcConnector.ExecTransaction(clsConsignment.GetSQL_Update_TMS_Consignment(typConsignment, typConnection))
+                If bIsOK Then bIsOK = clsConsignmentLine.SaveConsignmentLines(typConsignment, typConnection)
+                If bIsOK Then bIsOK = clsConsignmentExtraCharge.SaveConsignmentExtraChargeLines(typConsignment, typConnection)
+                If bIsOK Then
+                    Dim sSQLQuery As String = "DECLARE @ConsignmentID AS  Bigint " & vbCrLf
+                    sSQLQuery &= " SET @ConsignmentID = " & .ID & vbCrLf
+                    sSQLQuery &= clsConsignmentCost.GetSQL_Save_TMS_ConsignmentCost(typConsignment, False, typConnection)
+                    bIsOK = typConnection.dbcConnector.ExecTransaction(sSQLQuery)
+                End If
+                If bIsOK Then
+                    For Each typRevenue As cls_TMS_ConsignmentRevenue In .RevenueLines
+                        typRevenue.ConsignmentID = .ID
+                    Next
+                    bIsOK = clsConsignmentRevenue.SaveTMS_ConsignmentRevenueList(.RevenueLines, typConnection)
+                End If
+                If bIsOK Then AuditLog(ENumAuditLog_SourceName.TMS_Consignment, EnumAuditLog_Action.UPDATE, .ID, "Consignment No: " & .Consignment_Number, typConnection)
+            End With
+
+            If Not bUseTransaction Then
+                If bIsOK Then bIsOK = typConnection.dbcConnector.CommitTransaction()
+                If Not bIsOK Then
+                    typConnection.dbcConnector.RollbackTransaction()
+                    If clsCommonFunctions.IsDeadlock(typConnection.dbcConnector.GetErrorException, typConnection) Then
+                        If clsCommonFunctions.ShouldRetryDeadlock(typConnection.dbcConnector, iRetryNumber, typConnection) Then
+                            Return UpdateConsignment(typConsignment, typConnection, bUseTransaction, iRetryNumber + 1, False)
+                        End If
+                    ElseIf typConnection.dbcConnector.GetErrorException IsNot Nothing Then
+                        typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                        typConnection.dbcConnector.ClearErrorException()
+                    End If
+                End If
+            End If
+        Catch excError As Exception
+            If Not bUseTransaction Then typConnection.dbcConnector.RollbackTransaction()
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, excError, MsgBoxStyle.Critical)
+            Return False
+        End Try
+        Return bIsOK
+    End Function
+
+    ''' <summary>
     ''' For each earlier unmatched scan, this method does four things. It moves the current
     ''' planning location to the scanning depot, moves the pickup or delivery depot if that
     ''' depot serves the sender or receiver area, links the scan to the item line with the same

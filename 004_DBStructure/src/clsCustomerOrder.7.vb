@@ -38,13 +38,13 @@ Partial Public Class clsCustomerOrder
                 lCustomerOrderStatus = GetCustomerOrderStatus(lCustomerOrderID, typConnection2)
                 ' Statuses other than those listed are left alone and the order stays in the list.
                 Select Case clsParamVar.GetEnum(typConnection2, "CUSTOMER_ORDER_PHYSICAL_STATUS", lCustomerOrderStatus, ReturnTypes.NumField1, False)
-                    Case clsCustomerOrderEnums.ENUM_CUSTOMER_ORDER_PHYSICAL_STATUS.PARTIALLY_PICKED, clsCustomerOrderEnums.ENUM_CUSTOMER_ORDER_PHYSICAL_STATUS.PARTIALLY_PICKED_IN_QUEUE
+                    Case eCustOrdPhysicalStatus.PartPicked, eCustOrdPhysicalStatus.PARTIALLY_PICKED_IN_QUEUE
                         ' A False result, including after a handled exception, sends the order to
                         ' the bulk pick slip list.
                         If Not AutoDespatch(lCustomerOrderID, typConnection2, typRePriceConsignment) Then
                             lstBulkPickSlips.Add(lCustomerOrderID)
                         End If
-                    Case clsCustomerOrderEnums.ENUM_CUSTOMER_ORDER_PHYSICAL_STATUS.AWAITING_STOCK
+                    Case eCustOrdPhysicalStatus.AWAITING_STOCK
                         lstBulkPickSlips.Add(lCustomerOrderID)
                 End Select
                 RaiseEvent OrderProcessed(Me, New EventArgs)
@@ -141,7 +141,7 @@ Partial Public Class clsCustomerOrder
             If AutoDespatch AndAlso dTotalQty = 0 Then
                 ' The order is saved as READY_TO_DESPATCH, and the result of the save becomes the
                 ' return value.
-                typOrder.OperationalStatusID = clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", clsCustomerOrderEnums.ENUM_CUSTOMER_ORDER_PHYSICAL_STATUS.READY_TO_DESPATCH, ReturnTypes.NumField1, False)
+                typOrder.OperationalStatusID = clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.READY_TO_DESPATCH, ReturnTypes.NumField1, False)
                 AutoDespatch = UpdateCustomerOrder(typOrder, False, False, typConnection, typRePriceConsignment)
             End If
         Catch ex As Exception

@@ -44,7 +44,7 @@ Public Class clsDistributions_DebtorJournal
 			Application.DoEvents()
 
 			lDistributionHeaderID = 0
-			lDocumentRefTypeID = typConnection.prmParameters.GetParamID("DOCUMENT_REF_TYPE", SearchParam_Types.Financials, eModule_PaymentTransactionTypeTypes.DebtorJournal, SearchParam_SortByTypes.Description)
+			lDocumentRefTypeID = typConnection.prmParameters.GetParamID("DOCUMENT_REF_TYPE", SearchParam_Types.Financials, eDocumentReferenceType.Debtor_Journal, SearchParam_SortByTypes.Description)
 			bResult = typConnection.dbcConnector.BeginTransaction()
 
 			' When the period, journal type or status lookup fails, the header comes back with
@@ -179,7 +179,7 @@ Public Class clsDistributions_DebtorJournal
 			Application.DoEvents()
 
 			lDistributionHeaderID = 0
-			lDocumentRefTypeID = typConnection.prmParameters.GetParamID("DOCUMENT_REF_TYPE", SearchParam_Types.Financials, eModule_PaymentTransactionTypeTypes.DebtorJournal, SearchParam_SortByTypes.Description)
+			lDocumentRefTypeID = typConnection.prmParameters.GetParamID("DOCUMENT_REF_TYPE", SearchParam_Types.Financials, eDocumentReferenceType.Debtor_Journal, SearchParam_SortByTypes.Description)
 			bResult = typConnection.dbcConnector.BeginTransaction()
 
 			typJournalHeader = GetJournalHeader(typConnection)
@@ -287,7 +287,7 @@ Public Class clsDistributions_DebtorJournal
 			Application.DoEvents()
 
 			lDistributionHeaderID = 0
-			lDocumentRefTypeID = typConnection.prmParameters.GetParamID("DOCUMENT_REF_TYPE", SearchParam_Types.Financials, eModule_PaymentTransactionTypeTypes.DebtorJournal, SearchParam_SortByTypes.Description)
+			lDocumentRefTypeID = typConnection.prmParameters.GetParamID("DOCUMENT_REF_TYPE", SearchParam_Types.Financials, eDocumentReferenceType.Debtor_Journal, SearchParam_SortByTypes.Description)
 			bResult = typConnection.dbcConnector.BeginTransaction()
 
 			typJournalHeader = GetJournalHeader(typConnection)
@@ -383,7 +383,7 @@ Public Class clsDistributions_DebtorJournal
 
 			lJournalTypeID = typConnection.prmParameters.GetParamID("JOURNAL_TYPE", SearchParam_Types.Financials, DBStructure.eModule_FinancialJournalTypes.DebtorJournal, SearchParam_SortByTypes.Description)
 			If lJournalTypeID < 1 Then Return typJournalHeader
-			lJournalReviewProcessStatusID = typConnection.prmParameters.GetParamID("JOURNAL_REVIEW_PROCESS_STATUS", SearchParam_Types.Financials, eModule_JournalReviewProcessStatus.Approved, SearchParam_SortByTypes.Description)
+			lJournalReviewProcessStatusID = typConnection.prmParameters.GetParamID("JOURNAL_REVIEW_PROCESS_STATUS", SearchParam_Types.Financials, eJournalReviewProcessStatus.Approved, SearchParam_SortByTypes.Description)
 			If lJournalReviewProcessStatusID < 1 Then Return typJournalHeader
 
 			typJournalHeader.Active = YesNoType.Yes

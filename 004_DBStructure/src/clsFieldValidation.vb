@@ -115,12 +115,12 @@ Public Class clsFieldValidation
 						' nothing here and is checked only on save.
 						Dim enumReturn = clsParamVar.GetEnum(typConnection, "FIELD_VALIDATION_TYPE", typParam.NumField2, ReturnTypes.NumField1, False)
 						Select Case enumReturn
-							Case EnumFieldValidationType.MAXLENGTH
+							Case eFieldValidationType.MaxLength
 								' If several rows of one type exist, the last one read wins.
 								txtBaseTextBox.MaxLength = iVal
-							Case EnumFieldValidationType.MINLENGTH
+							Case eFieldValidationType.MinLength
 								txtBaseTextBox.MinLength = iVal
-							Case EnumFieldValidationType.NON_EMPTY
+							Case eFieldValidationType.Required
 						End Select
 				End Select
 			Next
@@ -178,13 +178,13 @@ Public Class clsFieldValidation
 						Dim txtBaseTextBox As BaseTextBox = txtTextbox
 						Dim enumReturn = clsParamVar.GetEnum(typConnection, "FIELD_VALIDATION_TYPE", typParam.NumField2, ReturnTypes.NumField1, False)
 						Select Case enumReturn
-							Case EnumFieldValidationType.MAXLENGTH
+							Case eFieldValidationType.MaxLength
 								' With a limit of 10, a 10-character text passes and 11 characters
 								' fail.
 								bReturn = txtTextbox.TextLength <= iVal
-							Case EnumFieldValidationType.MINLENGTH
+							Case eFieldValidationType.MinLength
 								bReturn = txtTextbox.TextLength >= iVal
-							Case EnumFieldValidationType.NON_EMPTY
+							Case eFieldValidationType.Required
 								' Whitespace-only text fails here, although MINLENGTH counts it,
 								' e.g. "   " has length 3.
 								bReturn = Not String.IsNullOrWhiteSpace(txtTextbox.Text)

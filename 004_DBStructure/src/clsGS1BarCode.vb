@@ -47,7 +47,7 @@ Public Class clsGS1Barcode
                 length = clsParamVar.GetValue(typConnection, "GS1_PREFIX", LANTAVIA.Enums.ReturnTypes.NumField4, lGS1Prefix, LANTAVIA.Enums.ReturnTypes.NumField3, False, False)
                 hasDecimalSeparator = Val(clsParamVar.GetValue(typConnection, "GS1_PREFIX", LANTAVIA.Enums.ReturnTypes.NumField4, lGS1Prefix, LANTAVIA.Enums.ReturnTypes.NumField6, False, False))
                 Select Case clsParamVar.GetEnum(typConnection, "DATA_TYPE", dataType, LANTAVIA.Enums.ReturnTypes.NumField2, False)
-                    Case LANTAVIA.Enums.GS1DataType.VARIABLE_DATE
+                    Case enumDataType.Date
                         ' A configured length of 6 means yyMMdd; any other length is read as
                         ' yyyyMMdd. Text that does not parse as a date throws, the handler reports
                         ' it, and the fields read so far are returned.
@@ -59,12 +59,12 @@ Public Class clsGS1Barcode
                         ' Text shorter than the prefix plus the configured length makes Substring
                         ' throw, with the same partial result as above.
                         sBarcode = sBarcode.Substring(sPrefix.Length + length)
-                    Case LANTAVIA.Enums.GS1DataType.VARIABLE_NUMERIC
+                    Case enumDataType.Number
                         If hasDecimalSeparator = LANTAVIA.Enums.YesNoType.YesValue Then
                             Dim decNumericValue As Decimal = Val(Mid(sBarcode, sPrefix.Length + 1, length))
                             sBarcode = Mid(sBarcode, sPrefix.Length + length + 1)
                         End If
-                    Case LANTAVIA.Enums.GS1DataType.VARIABLE_STRING
+                    Case enumDataType.String
                         If hasDecimalSeparator = LANTAVIA.Enums.YesNoType.YesValue Then
                             ' When the flag is Yes, the string has the fixed configured length.
                             ' Otherwise it runs up to the next ESC character or to the end.
@@ -86,22 +86,22 @@ Public Class clsGS1Barcode
                 ' therefore match its data type, or a value from an earlier prefix is stored.
                 lantaviaField = Val(clsParamVar.GetValue(typConnection, "GS1_PREFIX", LANTAVIA.Enums.ReturnTypes.NumField4, lGS1Prefix, LANTAVIA.Enums.ReturnTypes.NumField5, False, False))
                 Select Case clsParamVar.GetEnum(typConnection, "LANTAVIA_FIELD", lantaviaField, LANTAVIA.Enums.ReturnTypes.NumField2, False)
-                    Case LANTAVIA.Enums.GS1LANTAVIAField.PRODUCT_CODE
+                    Case eLANTAVIAField.ProductCode
                         typGS1Barcode.ProductCode = sValue
                         typGS1Barcode.HasProductCode = True
-                    Case LANTAVIA.Enums.GS1LANTAVIAField.SERIAL_BATCH
+                    Case eLANTAVIAField.SerialBatch
                         typGS1Barcode.SerialBatch = sValue
                         typGS1Barcode.HasAnySerialBatchInfo = True
-                    Case LANTAVIA.Enums.GS1LANTAVIAField.USE_BY_DATE
+                    Case eLANTAVIAField.UseByDate
                         typGS1Barcode.UseByDate = dtmBarcode
                         typGS1Barcode.HasAnySerialBatchInfo = True
                     ' The pallet and product-barcode fields set no Has flag. A barcode that yields
                     ' only these is therefore handled as non-GS1 by GetBarcodeParts.
-                    Case LANTAVIA.Enums.GS1LANTAVIAField.PACKAGE_BARCODE
+                    Case eLANTAVIAField.PalletBarcode
                         typGS1Barcode.PalletBarcode = sValue
-                    Case LANTAVIA.Enums.GS1LANTAVIAField.PRODUCT_BARCODE
+                    Case eLANTAVIAField.ProductBarcode
                         typGS1Barcode.ProductBarcode = sValue
-                    Case LANTAVIA.Enums.GS1LANTAVIAField.MFG_DATE
+                    Case eLANTAVIAField.MfgDate
                         typGS1Barcode.MfgDate = dtmBarcode
                         typGS1Barcode.HasAnySerialBatchInfo = True
                 End Select

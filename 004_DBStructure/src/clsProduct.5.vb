@@ -460,13 +460,13 @@ Partial Public Class clsProduct
                     ' sSearch2 is compared numerically with eProductSearchFilterType. Non-numeric
                     ' or unrecognised values add no filter.
                     Select Case Val(sSearch2)
-                        Case eProductSearchFilterType.StockItems
+                        Case eProdSearchType.InventoryProducts
                             sTmpSQL = " NonInventoryItem = " & YesNoType.No
-                        Case eProductSearchFilterType.MakeItems
+                        Case eProdSearchType.ManufacturedProducts
                             sTmpSQL = " MakeItem = " & YesNoType.Yes
-                        Case eProductSearchFilterType.BuyItems
+                        Case eProdSearchType.PurchasedProducts
                             sTmpSQL = " BuyItem = " & YesNoType.Yes
-                        Case eProductSearchFilterType.SaleableItems
+                        Case eProdSearchType.SalesProducts
                             sTmpSQL = " NonSaleableItem = " & YesNoType.No
                         Case Else
                             'If secondary search is set to "No Filter" we should see all;

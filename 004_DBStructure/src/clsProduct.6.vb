@@ -348,16 +348,16 @@ Partial Public Class clsProduct
             End If
             ' An unknown interval leaves the use-by date equal to the manufacturing date.
             Select Case clsParamVar.GetEnum(typConnection, "INTERVAL", intShelfLifeIntervalID, ReturnTypes.NumField1, False)
-                Case eDateIntervals.DAY
+                Case EnumIntervalType.Day
                     dteUseBy = dteMfgDate.AddDays(intShelfLifeInterval)
-                Case eDateIntervals.MONTH
+                Case EnumIntervalType.Month
                     ' AddMonths clamps the day, so 31 January plus 1 month gives 28 or 29
                     ' February.
                     dteUseBy = dteMfgDate.AddMonths(intShelfLifeInterval)
-                Case eDateIntervals.WEEK
+                Case EnumIntervalType.Week
                     ' Weeks are turned into days, so 2 weeks adds 14 days.
                     dteUseBy = dteMfgDate.AddDays(intShelfLifeInterval * 7)
-                Case eDateIntervals.YEAR
+                Case EnumIntervalType.Year
                     dteUseBy = dteMfgDate.AddYears(intShelfLifeInterval)
             End Select
         Catch ex As Exception

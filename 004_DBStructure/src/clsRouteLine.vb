@@ -154,18 +154,18 @@ Public Class clsRouteLine
             sSQL &= " , [RouteLines].RefType AS RefType"
             sSQL &= " , [RouteLines].Distance AS Distance"
             sSQL &= " , [RouteLines].Sequence AS Sequence"
-            sSQL &= " , CASE WHEN RefType = " & eRouteType.DEPOT & " THEN " & vbCrLf
+            sSQL &= " , CASE WHEN RefType = " & RouteTypeEnum.Depot & " THEN " & vbCrLf
             sSQL &= "    [TMS_Depot].[Code] " & vbCrLf
-            sSQL &= "  WHEN RefType = " & eRouteType.PICK_UP_DELIVERY & " THEN " & vbCrLf
+            sSQL &= "  WHEN RefType = " & RouteTypeEnum.Area & " THEN " & vbCrLf
             sSQL &= "    [PickupDeliveryArea].[Code] " & vbCrLf
-            sSQL &= "  WHEN RefType = " & eRouteType.CODE & " THEN " & vbCrLf
+            sSQL &= "  WHEN RefType = " & RouteTypeEnum.WayPoint & " THEN " & vbCrLf
             sSQL &= "    '' " & vbCrLf
             sSQL &= "  END AS [Code] "
-            sSQL &= " , CASE WHEN RefType = " & eRouteType.DEPOT & " THEN " & vbCrLf
+            sSQL &= " , CASE WHEN RefType = " & RouteTypeEnum.Depot & " THEN " & vbCrLf
             sSQL &= "    [TMS_Depot].[Name] " & vbCrLf
-            sSQL &= "  WHEN RefType = " & eRouteType.PICK_UP_DELIVERY & " THEN " & vbCrLf
+            sSQL &= "  WHEN RefType = " & RouteTypeEnum.Area & " THEN " & vbCrLf
             sSQL &= "    [PickupDeliveryArea].[Description] " & vbCrLf
-            sSQL &= "  WHEN RefType = " & eRouteType.CODE & " THEN " & vbCrLf
+            sSQL &= "  WHEN RefType = " & RouteTypeEnum.WayPoint & " THEN " & vbCrLf
             sSQL &= "    [RouteLines].[Description] " & vbCrLf
             sSQL &= "  END AS [Description] "
             ' RefTypeCode is the label of the ROUTE_CODE_LINE_TYPE parameter whose NumField1
@@ -175,8 +175,8 @@ Public Class clsRouteLine
             ' The RefType condition sits in each join, so a ReferenceID is only looked up in the
             ' table of its own type. The joins are LEFT, so a line still appears when the
             ' referenced row is missing.
-            sSQL &= " LEFT JOIN [TMS_Depot] ON ReferenceID = TMS_Depot.ID AND RefType = " & eRouteType.DEPOT
-            sSQL &= " LEFT JOIN [PickupDeliveryArea] ON ReferenceID = PickupDeliveryArea.ID AND RefType = " & eRouteType.PICK_UP_DELIVERY
+            sSQL &= " LEFT JOIN [TMS_Depot] ON ReferenceID = TMS_Depot.ID AND RefType = " & RouteTypeEnum.Depot
+            sSQL &= " LEFT JOIN [PickupDeliveryArea] ON ReferenceID = PickupDeliveryArea.ID AND RefType = " & RouteTypeEnum.Area
             sSQL &= " LEFT JOIN [Param] AS [P_LineType] ON [P_LineType].[Param] = " & typConnection.dbcConnector.Str2SQL("ROUTE_CODE_LINE_TYPE")
             sSQL &= "   AND [P_LineType].[NumField1] = RouteLines.RefType "
             sSQL &= " LEFT JOIN [Param_ML] AS [P_LineType_ML] ON [P_LineType_ML].[ParamID] = [P_LineType].[ID] "

@@ -457,14 +457,14 @@ Partial Public Class clsSalesOrder
                             Dim typDebtorCommsDetail As LANTAVIA.Entities.cls_DebtorCommsDetails = clsDebtorCommsDetails.GetDebtorCommsDetailsForInvoice(" Where DebtorID = " & typSalesOrder.CustomerID & " and ExportMailingtypeID = " & lExportMailingTypeEmail, typConnection)
                             Dim lDeliveryMethodID As Integer = clsParamVar.GetEnum(typConnection, "INVOICE_METHOD", typDebtorCommsDetail.DeliveryMethodID, LANTAVIA.Enums.ReturnTypes.NumField1, False)
                             Select Case lDeliveryMethodID
-                                Case LANTAVIA.Enums.InvoiceMethodType.PrintOnlyStatements
+                                Case eInvoiceMethod.Print
                                     'if statements, print order but don't email
                                     dPrintOrders.Add(typSalesOrder.InvoiceID, "")
-                                Case LANTAVIA.Enums.InvoiceMethodType.EmailandPrintStatements
+                                Case eInvoiceMethod.Email_Print
                                     'if statements, print and email invoices
                                     dPrintOrders.Add(typSalesOrder.InvoiceID, "")
                                     lstEmailOrder.Add(typSalesOrder.InvoiceID)
-                                Case LANTAVIA.Enums.InvoiceMethodType.EmailOnlyStatements
+                                Case eInvoiceMethod.Email
                                     'if statements, email invoices
                                     lstEmailOrder.Add(typSalesOrder.InvoiceID)
                                 ' Any other or unset delivery method falls back to printing.

@@ -346,9 +346,10 @@ Public Class clsSendSMS
 
             ' The test number is taken from TextField3 of TEST_SMS_RECEIVER, falling back to its
             ' Description.
-            sTestingModeMobile = typConnection.prmParameters.GetParamID("SYS_PREFERENCES", SearchParam_Types.Keyword, "TEST_SMS_RECEIVER", SearchParam_SortByTypes.TextField3).Trim() 'use the temp field as the number that can be contacted to test SMS
+            sTestingModeMobile = clsParamVar.GetValue(typConnection, "SYS_PREFERENCES", ReturnTypes.Code, "TEST_SMS_RECEIVER", ReturnTypes.TextField3).Trim() 'use the temp field as the number that can be contacted to test SMS
             If String.IsNullOrEmpty(sTestingModeMobile) Then
-                sTestingModeMobile = typConnection.prmParameters.GetParamID("SYS_PREFERENCES", SearchParam_Types.Keyword, "TEST_SMS_RECEIVER", SearchParam_SortByTypes.Paramater_Value_DESCRIPTION).Trim()
+                sTestingModeMobile = clsParamVar.GetValue(typConnection, "SYS_PREFERENCES", ReturnTypes.Code, "TEST_SMS_RECEIVER", ReturnTypes.Description).Trim()
+
             End If
             Dim objMessageMedia As New clsSendSMS_MessageMedia()
             Dim objTwilio As New clsSendSMS_Twilio()

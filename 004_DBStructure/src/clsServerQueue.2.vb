@@ -391,7 +391,7 @@ Partial Public Class clsServerQueue
             If bSave = True AndAlso clsClientPreferences.GetClientPrefDefaultID("AUTO_DESPATCH_ON_PICKCOMPLETE", typConnection) = clsYesNoVar.Yes(typConnection) AndAlso typServerQueue.ActionEnum = enumAction.PickDespatch Then
                 strSQL.Clear()
                 strSQL.AppendLine("INSERT INTO ServerQueue(ReferenceTypeEnum, ReferenceID, UserID, LogWhen, ActionEnum)")
-                strSQL.AppendLine("VALUES(" & enumReferenceType.CustomerOrder & ", " & lngOrderID & ", " & typServerQueue.UserID & ", GetDate(), " & enumAction.CustomerOrderDespatch & ")")
+                strSQL.AppendLine("VALUES(" & ReferenceType.CUSTOMERORDER & ", " & lngOrderID & ", " & typServerQueue.UserID & ", GetDate(), " & enumAction.CustomerOrderDespatch & ")")
                 bSave = typConnection.dbcConnector.ExecSQL(strSQL.ToString)
             End If
 

@@ -356,7 +356,7 @@ Partial Public Class clsServerQueue
                 ' number matching its pallet number; with the setting on, a new tracked package
                 ' number is always inserted.
                 If drPackage.Item("PackageNumberID") > 0 And Not creatPalletnoOnReceiptOrder Then
-                    typPackageNumber = clsPackageNumber.GetWMS_PackageNumber("WHERE PackageNumber = " & typConnection.dbcConnector.Str2SQL(CStr(drPackage.Item("PalletNo"))) & " AND StatusID = " & clsParamVar.GetID(typConnection, "PACKAGE_NUMBER_STATUS", PackageNumberStatusType.Tracked), typConnection, False)
+                    typPackageNumber = clsPackageNumber.GetWMS_PackageNumber("WHERE PackageNumber = " & typConnection.dbcConnector.Str2SQL(CStr(drPackage.Item("PalletNo"))) & " AND StatusID = " & clsParamVar.GetID(typConnection, "PACKAGE_NUMBER_STATUS", ePackageNumberStatus.Tracked), typConnection, False)
 
                 ElseIf creatPalletnoOnReceiptOrder Then
 
@@ -364,7 +364,7 @@ Partial Public Class clsServerQueue
                         .PackageNumber = CStr(drPackage.Item("PalletNo")),
                         .BarCode = CStr(drPackage.Item("Barcode")),
                         .PackageTypeID = CLng(drPackage.Item("PackageTypeID")),
-                        .StatusID = clsParamVar.GetID(typConnection, "PACKAGE_NUMBER_STATUS", PackageNumberStatusType.Tracked),
+                        .StatusID = clsParamVar.GetID(typConnection, "PACKAGE_NUMBER_STATUS", ePackageNumberStatus.Tracked),
                         .CreatedBy = lUserID,
                         .CreatedDate = Now,
                         .PackageID = 0

@@ -576,7 +576,7 @@ Public Class clsStockForecast
                 End If
 
                 'Beginning of Stock
-                If rowData.Item("DocumentType") = LANTAVIA.Enums.IssueTypes.InitialStock Then
+                If rowData.Item("DocumentType") = eForecastDocumentType.Initial Then
                     'Closing of Stock
                     dteETA = Date.Today.AddDays(-1)
                     If dteDateTime < Date.Today Then
@@ -588,7 +588,7 @@ Public Class clsStockForecast
                 End If
 
                 'ClosingStock
-                If rowData.Item("DocumentType") = LANTAVIA.Enums.IssueTypes.ClosingStock Then
+                If rowData.Item("DocumentType") = eForecastDocumentType.Closing Then
                     dteETA = dteUpToDate
                 End If
 
@@ -723,7 +723,7 @@ Public Class clsStockForecast
                 End If
 
                 'ClosingStock
-                If rowData.Item("DocumentType") = LANTAVIA.Enums.IssueTypes.ClosingStock Then
+                If rowData.Item("DocumentType") = eForecastDocumentType.Closing Then
                     dteToday = dteUpToDate
                 End If
                 If IsDBNull(rowData.Item("WIPQty")) Then
@@ -783,7 +783,7 @@ Line39:
 
                     rowNew.Item("ProductID") = decThisProductID
                     rowNew.Item("LineType") = LANTAVIA.Enums.StockForecastSummaryType.CalcForecast
-                    rowNew.Item("DocumentType") = LANTAVIA.Enums.IssueTypes.CalcStockMovement
+                    rowNew.Item("DocumentType") = eForecastDocumentType.CalcStockMovement
                     rowNew.Item("DocumentTypeDesc") = "Daily Forecast"
                     rowNew.Item("ETADate") = dteForecastDate
                     rowNew.Item("OrderNo") = ""
@@ -889,7 +889,7 @@ Line39:
 LineNext:
 
                 'SHOULD MFG JOBS INCREMENT Operations Usage?
-                If rowData.Item("DocumentType") = LANTAVIA.Enums.IssueTypes.MFGJobs Then
+                If rowData.Item("DocumentType") = eForecastDocumentType.MFGJobIssue Then
                     rowData.Item("StockOutAvg") = rowData.Item("StockOut")
 
                     If dteToday > _dteMFGStartForecast And dteToday <= dteUpToDate Then
@@ -1256,38 +1256,38 @@ LineNext:
                 Next
 
                 Select Case Val(dtsProductForecast.Tables(0).Rows(lRowCount).Item("DocumentType").ToString)
-                    Case LANTAVIA.Enums.IssueTypes.InitialStock
+                    Case eForecastDocumentType.Initial
                         row.Item("DocumentTypeDesc") = _sInitial
-                    Case LANTAVIA.Enums.IssueTypes.SalesOrder
+                    Case eForecastDocumentType.SalesOrder
                         row.Item("DocumentTypeDesc") = _sSalesOrder
-                    Case LANTAVIA.Enums.DocumentType.DocTypeSalesForecast
+                    Case eForecastDocumentType.SalesForecast
                         row.Item("DocumentTypeDesc") = _sSalesForecast
-                    Case LANTAVIA.Enums.IssueTypes.PurchaseOrder
+                    Case eForecastDocumentType.PurchaseOrder
                         row.Item("DocumentTypeDesc") = _sPurchaseOrder
-                    Case LANTAVIA.Enums.DocumentType.DocTypePurchaseForecast
+                    Case eForecastDocumentType.PurchaseForecast
                         row.Item("DocumentTypeDesc") = _sPurchaseForecast
-                    Case LANTAVIA.Enums.IssueTypes.MFGJobs
+                    Case eForecastDocumentType.MFGJobIssue
                         row.Item("DocumentTypeDesc") = _sMFGJobIssue
-                    Case LANTAVIA.Enums.IssueTypes.MFGJobComplete
+                    Case eForecastDocumentType.MFGJobComplete
                         row.Item("DocumentTypeDesc") = _sMFGJobComp
-                    Case LANTAVIA.Enums.IssueTypes.Batches
+                    Case eForecastDocumentType.BatchCardIssue
                         row.Item("DocumentTypeDesc") = _sBatchIssue
-                    Case LANTAVIA.Enums.DocumentType.DocTypeForecastBatchIssue
+                    Case eForecastDocumentType.BatchForecastIssue
                         row.Item("DocumentTypeDesc") = _sBatchForecastIssue
 
-                    Case LANTAVIA.Enums.IssueTypes.BatchesComplete
+                    Case eForecastDocumentType.BatchCardComp
                         row.Item("DocumentTypeDesc") = _sBatchComp
-                    Case LANTAVIA.Enums.DocumentType.DocTypeForecastBatchComplete
+                    Case eForecastDocumentType.BatchForecastComp
                         row.Item("DocumentTypeDesc") = _sBatchForecastComp
 
-                    Case LANTAVIA.Enums.IssueTypes.ClosingStock
+                    Case eForecastDocumentType.Closing
                         row.Item("DocumentTypeDesc") = _sClosing
                 End Select
                 bIsPastForecast = False
                 ' Sales and purchase forecasts dated before the first of the current month are
                 ' left out of the results entirely. Only the Else branch adds the row.
-                If ((dtsProductForecast.Tables(0).Rows(lRowCount).Item("DocumentType").ToString = LANTAVIA.Enums.DocumentType.DocTypeSalesForecast) Or
-                   (dtsProductForecast.Tables(0).Rows(lRowCount).Item("DocumentType").ToString = LANTAVIA.Enums.DocumentType.DocTypePurchaseForecast)) AndAlso
+                If ((dtsProductForecast.Tables(0).Rows(lRowCount).Item("DocumentType").ToString = eForecastDocumentType.SalesForecast) Or
+                   (dtsProductForecast.Tables(0).Rows(lRowCount).Item("DocumentType").ToString = eForecastDocumentType.PurchaseForecast)) AndAlso
                    IsDate(row.Item("ETADate")) AndAlso row.Item("ETADate") < dteThisMonth.Date Then
 
                     bIsPastForecast = True
@@ -1754,8 +1754,8 @@ LineNext:
                 decForecastQty = clsStockForecast.GetSales_Qty(lProductID, lWarehouseID, lCustID, True, dteDateFrom, dteDateTo, typConnection)
                 decSalesQty = clsStockForecast.GetSales_Qty(lProductID, lWarehouseID, lCustID, False, dteDateFrom, dteDateTo, typConnection)
 
-                If Not (decForecastQty > decSalesQty And rowSales.Item("IsForecast") = LANTAVIA.Enums.YesNo.No) AndAlso
-                   Not (decForecastQty < decSalesQty And rowSales.Item("IsForecast") = LANTAVIA.Enums.YesNo.Yes) Then
+                If Not (decForecastQty > decSalesQty And rowSales.Item("IsForecast") = LANTAVIA.Enums.YesNoType.No) AndAlso
+                   Not (decForecastQty < decSalesQty And rowSales.Item("IsForecast") = LANTAVIA.Enums.YesNoType.Yes) Then
                     decTotalQty += rowSales.Item("SOHQtyOrdered")
                 End If
             Next

@@ -77,7 +77,7 @@ Partial Public Class clsTMSPOD
             ' send step reports an error.
             SBQL.AppendLine("    , (SELECT TOP (1) EmailAddress                                                                                                                ")
             SBQL.AppendLine("       From Email                                                                                                                                 ")
-            SBQL.AppendLine("       Where (ReferenceType = " & ReferenceTypeEnum.Type_Warehouse & ") And (ReferenceID = TMS_Depot.ID)                                                                                 ")
+            SBQL.AppendLine("       Where (ReferenceType = " & ReferenceType.WAREHOUSE & ") And (ReferenceID = TMS_Depot.ID)                                                                                 ")
             SBQL.AppendLine("       Order By IsDefault DESC) As EmailAddress                                                                                                   ")
             SBQL.AppendLine("    From tms_pop                                                                                                                                  ")
             SBQL.AppendLine("    Left Join TMS_POP_CNItemLine On TMS_POP.ID = TMS_POP_CNItemLine.POPID          ")

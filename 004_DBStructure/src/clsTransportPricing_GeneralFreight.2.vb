@@ -144,7 +144,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                     typConsolConsig.ConsolidatedPricingFlag = YesNoType.Yes
                     ' For example, merged lines with subtotals of 40 and 60 give a SubTotal of
                     ' 100.
-                    typConsolConsig.SubTotal = CDec(lstConsigLines.Sum(Function(l) l.SubTotal))
+                    typConsolConsig.SubTotal = CDec(lstConsigLines.Sum(Function(l) l.LineTotal))
                     typConsolConsig.TotalWeight = CDec(lstConsigLines.Sum(Function(l) l.Weight))
                     typConsolConsig.TotalItems = lstConsigLines.Sum(Function(l) l.Items)
                     typConsolConsig.ConsolidatedPricingFlag = YesNoType.Yes
@@ -177,7 +177,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                                     ' Totals come from the same combined line list, so every depot
                                     ' copy has the same SubTotal, TotalWeight and TotalItems as
                                     ' the first one.
-                                    typConsolConsig.SubTotal = CDec(lstConsigLines.Sum(Function(l) l.SubTotal))
+                                    typConsolConsig.SubTotal = CDec(lstConsigLines.Sum(Function(l) l.LineTotal))
                                     typConsolConsig.TotalWeight = CDec(lstConsigLines.Sum(Function(l) l.Weight))
                                     typConsolConsig.TotalItems = lstConsigLines.Sum(Function(l) l.Items)
                                     typConsolConsig.ConsolidatedPricingFlag = YesNoType.Yes

@@ -477,6 +477,14 @@ Partial Public Class clsTransportPricing_GeneralFreight
 	End Function
 
 	''' <summary>
+	''' General freight prices the lines of a consignment; a sales order carries no freight lines,
+	''' so it is left as it is and False tells the caller that no price was made.
+	''' </summary>
+	Public Function Calculate(ByRef typSalesOrder As cls_SalesOrder) As Boolean Implements LANTAVIA.Interfaces.IConsignmentPricingInterface.Calculate
+		Return False
+	End Function
+
+	''' <summary>
 	''' bSkipEntry is only ever set to True here, so the caller must start it at False. The
 	''' checks depend on the consignment and the code, not on the line. When one matches, every
 	''' line gets the same message and the whole code is skipped.

@@ -337,15 +337,15 @@ Public Class cls_MELNEREX_Builder
                     End If
                     sSummaryFields &= ", "
                     Select Case fld.TotalFunction
-                        Case eTotalFunction.Sum
+                        Case enumTotalFunction.SUM
                             sSummaryFields &= "SUM("
-                        Case eTotalFunction.Average
+                        Case enumTotalFunction.AVG
                             sSummaryFields &= "AVG("
-                        Case eTotalFunction.Minimum
+                        Case enumTotalFunction.MIN
                             sSummaryFields &= "MIN("
-                        Case eTotalFunction.Maximum
+                        Case enumTotalFunction.MAX
                             sSummaryFields &= "MAX("
-                        Case eTotalFunction.Count
+                        Case enumTotalFunction.COUNT
                             sSummaryFields &= "COUNT("
                     End Select
                     sSummaryFields &= String.Format("[{0}]) AS [{1}]", sFieldName, sFieldName)

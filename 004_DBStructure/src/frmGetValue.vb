@@ -2,6 +2,7 @@ Imports LANTAVIA.Interfaces
 Imports CommonLibrary
 Imports CentralHandlerLibrary
 Imports LANTAVIA_DX_Controls.LANTAVIADataValidation
+Imports LANTAVIA.Enums
 
 Public Class frmGetValue : Inherits LANTAVIA_DX_Controls.LANTAVIA_DX_Form
 

@@ -2,6 +2,7 @@ Option Explicit On
 
 Imports LANTAVIAGrid
 Imports LANTAVIA.Entities
+Imports LANTAVIA.Enums
 
 Public Class frmPriceLevel
 

@@ -103,6 +103,38 @@ Partial Public Class frmPricing
 #End Region
 
 
+#Region "Properties"
+
+    Public Property Mode() As enumFormOpeningMode
+        Get
+            Return _eMode
+        End Get
+        Set(ByVal Value As enumFormOpeningMode)
+            _eMode = Value
+        End Set
+    End Property
+
+    Public Property PricingType() As enumPricingType
+        Get
+            Return _ePricingType
+        End Get
+        Set(ByVal Value As enumPricingType)
+            _ePricingType = Value
+        End Set
+    End Property
+
+    Public Property PricingHeader() As cls_PricingHeader
+        Get
+            Return _typPricingHeader
+        End Get
+        Set(ByVal Value As cls_PricingHeader)
+            _typPricingHeader = Value
+        End Set
+    End Property
+
+#End Region
+
+
 #Region "New"
     ''' <summary>
     ''' The function object and the connection are set before InitializeComponent. Keep that order

@@ -133,7 +133,7 @@ Partial Public Class frmProductPriceLevels
             End If
 
             ' Val turns a missing or non-numeric setting into 0.
-            _lLastPurchaseCostID = Val(_typDefaultInventoryPricing.GetValue("COST_DISPLAY_TYPE"))
+            _lLastPurchaseCostID = Val(_typDefaultInventoryPricing.GetValue("COST_DISPLAY_TYPE", LANTAVIA.Enums.EnumReturnValue.Value))
             _iPrintObject = New clsPrintObject
             dtpEffectiveDate.Value = Now
             InitialiseTextbox()
@@ -165,7 +165,7 @@ Partial Public Class frmProductPriceLevels
             End If
 
             'of default defaulted to All Prices should be inactive then it should be unchecked at the start
-            If Val(_typDefaultValueVar.GetValue("DEFAULT_INCLUDE_INACTIVE")) = clsYesNoVar.GetValue(_typConnection, YesNoType.Yes) Then
+            If Val(_typDefaultValueVar.GetValue("DEFAULT_INCLUDE_INACTIVE", LANTAVIA.Enums.EnumReturnValue.Value)) = clsYesNoVar.GetValue(_typConnection, YesNoType.Yes) Then
                 chkActive.Checked = False
             End If
 
@@ -183,7 +183,7 @@ Partial Public Class frmProductPriceLevels
         Try
             txtProductGroup.CentralHandler = _typConnection.chlHandler
             txtProduct.CentralHandler = _typConnection.chlHandler
-            txtProduct.SearchField1Value = GetIMS_PrincipalID(_eSystemType, _typConnection)
+            txtProduct.SearchField1Value = WMS_CommonFunction.GetIMS_PrincipalID(_eSystemType, _typConnection)
 
             txtProduct.DetailsObject = New clsProduct
 
@@ -193,7 +193,7 @@ Partial Public Class frmProductPriceLevels
             ' assignment, so 2.5 becomes 2. Out-of-range values are clamped unevenly: 8 becomes 6,
             ' but -1 becomes 3. The result is used as a combo index, so the combo needs at least
             ' seven entries.
-            Dim lPrecisionAmount As Integer = Val(_typDefaultValueVar.GetValue("PRECISIONS_FOR_RESULT"))
+            Dim lPrecisionAmount As Integer = Val(_typDefaultValueVar.GetValue("PRECISIONS_FOR_RESULT", LANTAVIA.Enums.EnumReturnValue.Value))
             Select Case lPrecisionAmount
                 Case < 0
                     lPrecisionAmount = 3
@@ -299,7 +299,7 @@ Partial Public Class frmProductPriceLevels
             typStyleFormat.ApplyToRow = False
             typStyleFormat.Column = gdvPriceLevelSelect.Columns("DefaultDiscount")
             typStyleFormat.Appearance.ForeColor = System.Drawing.Color.Black
-            typStyleFormat.Appearance.BackColor = GetBrowseFieldColour(_typConnection)
+            typStyleFormat.Appearance.BackColor = clsSystemColour.GetBrowseFieldColour(_typConnection)
             typStyleFormat.Appearance.Options.UseBackColor = True
             typStyleFormat.Appearance.Font = New Font(typOptionalButtonFont.FontFamily, typOptionalButtonFont.Size, FontStyle.Bold)
             gdvPriceLevelSelect.FormatConditions.Add(typStyleFormat)
@@ -311,7 +311,7 @@ Partial Public Class frmProductPriceLevels
             typStyleFormat.ApplyToRow = False
             typStyleFormat.Column = gdvPriceLevelSelect.Columns("MarkUpPercent")
             typStyleFormat.Appearance.ForeColor = System.Drawing.Color.Black
-            typStyleFormat.Appearance.BackColor = GetBrowseFieldColour(_typConnection)
+            typStyleFormat.Appearance.BackColor = clsSystemColour.GetBrowseFieldColour(_typConnection)
             typStyleFormat.Appearance.Options.UseBackColor = True
             typStyleFormat.Appearance.Font = New Font(typOptionalButtonFont.FontFamily, typOptionalButtonFont.Size, FontStyle.Bold)
             gdvPriceLevelSelect.FormatConditions.Add(typStyleFormat)
@@ -329,7 +329,7 @@ Partial Public Class frmProductPriceLevels
             If Me.gdvPriceLevelSelect.FocusedColumn.FieldName = "DefaultDiscount" Or
            Me.gdvPriceLevelSelect.FocusedColumn.FieldName = "MarkUpPercent" Then
 
-                Me.gdvPriceLevelSelect.ActiveEditor.BackColor = GetBrowseFieldColour(_typConnection)
+                Me.gdvPriceLevelSelect.ActiveEditor.BackColor = clsSystemColour.GetBrowseFieldColour(_typConnection)
             Else
                 Me.gdvPriceLevelSelect.ActiveEditor.BackColor = System.Drawing.SystemColors.Window
             End If
@@ -372,14 +372,14 @@ Partial Public Class frmProductPriceLevels
                 bReadOnlyCol = True
             End If
 
-            ChangeReadOnlyColumn(gdvPriceLevelSelect, "DefaultDiscount", bReadOnlyCol, _typConnection)
-            ChangeReadOnlyColumn(gdvPriceLevelSelect, "MarkUpPercent", bReadOnlyCol, _typConnection)
+            clsCommonFunctions.ChangeReadOnlyColumn(gdvPriceLevelSelect, "DefaultDiscount", bReadOnlyCol, _typConnection)
+            clsCommonFunctions.ChangeReadOnlyColumn(gdvPriceLevelSelect, "MarkUpPercent", bReadOnlyCol, _typConnection)
 
             ' A level whose OriginalMarkup is zero keeps MarkUpPercent read-only even when it is
             ' selected; only DefaultDiscount becomes editable.
             If bReadOnlyCol = False Then
                 If Val(dtvPriceLevels(iRowIndex).Item("OriginalMarkup").ToString) = 0 Then
-                    ChangeReadOnlyColumn(gdvPriceLevelSelect, "MarkUpPercent", True, _typConnection)
+                    clsCommonFunctions.ChangeReadOnlyColumn(gdvPriceLevelSelect, "MarkUpPercent", True, _typConnection)
                 End If
             End If
 
@@ -431,9 +431,9 @@ Partial Public Class frmProductPriceLevels
                 Val(ldtAuto(iRowIndex).Item("Selected")) = 0 Or
                 chkApplyGridPct.Checked = False Then
 
-                ChangeReadOnlyColumn(gdvPriceLevelSelect, "MarkUpPercent", True, _typConnection)
+                clsCommonFunctions.ChangeReadOnlyColumn(gdvPriceLevelSelect, "MarkUpPercent", True, _typConnection)
             Else
-                ChangeReadOnlyColumn(gdvPriceLevelSelect, "MarkUpPercent", False, _typConnection)
+                clsCommonFunctions.ChangeReadOnlyColumn(gdvPriceLevelSelect, "MarkUpPercent", False, _typConnection)
             End If
         Catch ex As Exception
             _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name(), ex, MsgBoxStyle.Critical)
@@ -465,8 +465,8 @@ Partial Public Class frmProductPriceLevels
 
             If Me.gdvPriceLevelSelect.FocusedColumn.FieldName = "Selected" Then
             End If
-            ChangeReadOnlyColumn(gdvPriceLevelSelect, "DefaultDiscount", bReadOnlyCol, _typConnection)
-            ChangeReadOnlyColumn(gdvPriceLevelSelect, "MarkUpPercent", bReadOnlyCol, _typConnection)
+            clsCommonFunctions.ChangeReadOnlyColumn(gdvPriceLevelSelect, "DefaultDiscount", bReadOnlyCol, _typConnection)
+            clsCommonFunctions.ChangeReadOnlyColumn(gdvPriceLevelSelect, "MarkUpPercent", bReadOnlyCol, _typConnection)
 
             If Not gdvPriceLevelSelect.ActiveEditor Is Nothing Then
                 If bReadOnlyCol Then
@@ -534,7 +534,7 @@ Partial Public Class frmProductPriceLevels
     ''' </summary>
     Private Sub SetControlPosition(ByRef ctlLastControl As Control, ByVal ctlCurrentControl As Control, Optional lblCurrentLabel As LANTAVIA_DX_Controls.LANTAVIA_DX_Label = Nothing)
         Try
-            If IsControlVisible(ctlCurrentControl, _typConnection) Then
+            If clsCommonFunctions.IsControlVisible(ctlCurrentControl, _typConnection) Then
                 ctlCurrentControl.Top = ctlLastControl.Top + ctlLastControl.Height + 3
                 If lblCurrentLabel IsNot Nothing Then
                     lblCurrentLabel.Top = ctlCurrentControl.Top

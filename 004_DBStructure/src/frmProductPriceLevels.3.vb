@@ -262,7 +262,7 @@ Partial Public Class frmProductPriceLevels
 
     Private Sub btnExport_Click(sender As Object, e As EventArgs) Handles btnExport.Click
         Try
-            clsExportClass.ExportFile(grdPriceLevel, Me.Text, False)
+            clsExportClass.ExportFile(grdPriceLevel, Me.Text, _typConnection)
         Catch ex As System.Exception
             _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, vbCritical)
         End Try

@@ -59,8 +59,8 @@ Partial Public Class frmProductPriceLevelsListing
             _eSystemType = Value
 
             ' Points the product lookup at the menu and principal for this system type.
-            txtProduct.MenuName = GetProduct_MenuName_Listbox(Value, _typConnection)
-            txtProduct.SearchField1Value = GetIMS_PrincipalID(Value, _typConnection)
+            txtProduct.MenuName = WMS_CommonFunction.GetProduct_MenuName_Listbox(Value, _typConnection)
+            txtProduct.SearchField1Value = WMS_CommonFunction.GetIMS_PrincipalID(Value, _typConnection)
         End Set
 
     End Property

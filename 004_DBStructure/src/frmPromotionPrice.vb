@@ -131,6 +131,76 @@ Partial Public Class frmPromotionPrice
 		End Try
 	End Sub
 
+	Private Sub LoadCustExclCustomerGroupDets(bAlwaysBrowse As Boolean)
+		Try
+
+			Dim dvCustExcl As DataView
+			dvCustExcl = CType(grdCustExclusions.DataSource, DataView)
+
+			If Val(dvCustExcl(grdCustExclusions.CurrentRowIndex)("CustomerID").ToString) > 0 Or Val(dvCustExcl(grdCustExclusions.CurrentRowIndex)("DeliveryRunID").ToString) > 0 Then
+				_typConnection.chlHandler.MLMsg_Handler("frmPromotionPrice_2", MsgBoxStyle.Exclamation)
+				dvCustExcl(grdCustExclusions.CurrentRowIndex)("CustomerGroupCode") = ""
+				Exit Sub
+			End If
+
+			_txtBrowseBox.Text = gdvCustExclusions.GetFocusedRowCellValue("CustomerGroupCode").ToString
+			_txtBrowseBox.ParamName = "CUSTOMER_GROUP"
+			_txtBrowseBox.MenuName = ""
+			_txtBrowseBox.DetailsObject = Nothing
+			_txtBrowseBox.SearchField1Value = ""
+			_txtBrowseBox.SearchField2Value = ""
+			_txtBrowseBox.LookupCode(bAlwaysBrowse)
+
+			If _txtBrowseBox.ID > 0 Then
+				With dvCustExcl(grdCustExclusions.CurrentRowIndex)
+					.Item("CustomerGroupID") = _txtBrowseBox.ID
+					.Item("CustomerGroupCode") = _txtBrowseBox.Code
+					.Item("CustomerGroupDesc") = _txtBrowseBox.Description
+					If gdvCustExclusions.ActiveEditor IsNot Nothing Then
+						gdvCustExclusions.ActiveEditor.Text = _txtBrowseBox.Code
+					End If
+				End With
+			End If
+
+			grdCustExclusions.RefreshDataSource()
+
+			AddNewExcludeCustLine()
+
+		Catch Ex As Exception
+			_typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, Ex, MsgBoxStyle.Critical)
+		End Try
+	End Sub
+
+	Private Sub AddNewExcludeCustLine()
+		Try
+
+			Dim dvCustExcl As DataView
+			Dim bIsNewLineNeeded As Boolean
+
+			If grdCustExclusions.DataSource Is Nothing Then Exit Sub
+			dvCustExcl = CType(grdCustExclusions.DataSource, DataView)
+
+			If _eMode = LANTAVIA.Enums.enumFormOpeningMode.View Then Exit Sub
+
+			If dvCustExcl.Count = 0 Then
+				bIsNewLineNeeded = True
+			Else
+				With dvCustExcl(dvCustExcl.Count - 1)
+					If Val(.Item("CustomerID").ToString) > 0 OrElse Val(.Item("CustomerGroupID").ToString) > 0 OrElse Val(.Item("DeliveryRunID").ToString) > 0 Then
+						bIsNewLineNeeded = True
+					End If
+				End With
+			End If
+
+			If bIsNewLineNeeded Then
+				dvCustExcl.Table.Rows.Add(dvCustExcl.Table.NewRow())
+			End If
+
+		Catch Ex As Exception
+			_typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, Ex, MsgBoxStyle.Critical)
+		End Try
+	End Sub
+
 #Region "Product Prices Grid"
 	Private Sub AddNewProductLine()
 

@@ -5,6 +5,7 @@ Imports LANTAVIA.Entities
 Imports LANTAVIA.Interfaces
 Imports DevExpress.XtraGrid.Views.Base
 Imports DevExpress.XtraGrid.Views.Grid
+Imports LANTAVIA.Enums
 
 Public Class frmRounding
     Inherits LANTAVIA_DX_Controls.LANTAVIA_DX_Form

@@ -13,5 +13,6 @@ namespace LANTAVIA.Entities
         public string ProspectName { get; set; } = "";
         public long PostalAddressID { get; set; }
         public string PostalContactPerson { get; set; } = "";
+        public cls_Address PostalAddress { get; set; } = new cls_Address();
     }
 }

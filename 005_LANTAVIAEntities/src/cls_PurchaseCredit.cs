@@ -37,5 +37,6 @@ namespace LANTAVIA.Entities
         public DateTime DespatchDate { get; set; }
         public string ReceiverTelephoneNo { get; set; } = "";
         public string ConsignmentRef { get; set; } = "";
+        public cls_Address ReceiverAddress { get; set; } = new cls_Address();
     }
 }

@@ -181,6 +181,11 @@ namespace LANTAVIA.Entities
         /// </summary>
         [Field(Sync = false)]
         public List<cls_PurchaseOrderBatchDetail> BatchDetailLines { get; set; } = new List<cls_PurchaseOrderBatchDetail>();
+        /// <summary>
+        /// A line is batched when it holds batch detail lines.
+        /// </summary>
+        [Field(Sync = false)]
+        public bool Batched => BatchDetailLines.Count > 0;
         [Field(Sync = false)]
         public List<cls_PurchaseOrderLabTest> PurchaseOrderLabTest { get; set; } = new List<cls_PurchaseOrderLabTest>();
         [Field(Sync = false)]

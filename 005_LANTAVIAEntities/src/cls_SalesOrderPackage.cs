@@ -21,5 +21,12 @@ namespace LANTAVIA.Entities
         {
             return (cls_SalesOrderPackage)MemberwiseClone();
         }
+        public string _ProductCode { get; set; } = "";
+        public string _ProductDesc { get; set; } = "";
+        public string SerialBatch { get; set; } = "";
+        public DateTime UseByDate { get; set; }
+        public DateTime MfgDate { get; set; }
+        public string _UOMCode { get; set; } = "";
+        public double Quantity { get; set; }
     }
 }

@@ -16,5 +16,15 @@ namespace LANTAVIA.Entities
         public string PalletNo { get; set; } = "";
         public YesNoType IncludeSlipSheet { get; set; }
         public string Barcode { get; set; } = "";
+        public long PackageTypeID { get; set; }
+        public DateTime DateEntered { get; set; }
+        public long EnteredByID { get; set; }
+        public YesNoType InStocktake { get; set; }
+        public YesNoType IsDespatched { get; set; }
+        public YesNoType IsReserved { get; set; }
+        public long PalletTypeID { get; set; }
+        public long PrincipalID { get; set; }
+        public long ProductID { get; set; }
+        public long WarehouseID { get; set; }
     }
 }

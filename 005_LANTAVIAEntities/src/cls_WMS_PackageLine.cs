@@ -17,5 +17,8 @@ namespace LANTAVIA.Entities
         public long GradeID { get; set; }
         public long PackageID { get; set; }
         public string _UOMCode { get; set; } = "";
+        public double OrigQuantity { get; set; }
+        public long ChildPackageID { get; set; }
+        public long _BinLocationID { get; set; }
     }
 }

@@ -17,5 +17,10 @@ namespace LANTAVIA.Entities
         public long PackageID { get; set; }
         public long PrefixID { get; set; }
         public long ReservedUserID { get; set; }
+        public string _PackageTypeCode { get; set; } = "";
+        public string _PackageTypeDesc { get; set; } = "";
+        public long _UOMID { get; set; }
+        public long CreatedBy { get; set; }
+        public DateTime CreatedDate { get; set; }
     }
 }

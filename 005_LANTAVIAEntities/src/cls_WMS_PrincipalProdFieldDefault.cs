@@ -13,5 +13,6 @@ namespace LANTAVIA.Entities
         public long PrincipalID { get; set; }
         public long FieldID { get; set; }
         public long ValueID { get; set; }
+        public ePrincipalProductDefaultFieldType _FieldEnum { get; set; }
     }
 }

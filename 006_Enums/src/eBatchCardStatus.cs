@@ -19,6 +19,5 @@ public enum eBatchCardStatus
     // Members the callers use that the list above did not hold.
     PENDING = 8, SCHEDULED = 9, Forced = 10, Hold = 11, Schedule = 12,
     eClosedBatchCardStatus = 13, eConfirmedBatchCardStatus = 14,
-    // Members the callers use that the list above did not hold.
     RELEASED_FOR_USE = 15
 }

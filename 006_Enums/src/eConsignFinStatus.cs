@@ -19,6 +19,5 @@ public enum eConsignFinStatus
     NoChange = 7, None = 8, IN_ACCOUNTS = 9, REPROCESSED = 10, POSTED = 11, NA = 12,
     NotApplicable = 13, NoCharge = 14, Deposited = 15, PendingDeposit = 16, AwaitingDeposit = 17,
     Raised = 18, CONSIGN_FIN_STATUS_PAID = 19, CONSIGN_FIN_STATUS_INVOICED_OFF = 20,
-    // Members the callers use that the list above did not hold.
     InProgress = 21, Edited = 22
 }

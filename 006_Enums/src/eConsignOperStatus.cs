@@ -45,6 +45,5 @@ public enum eConsignOperStatus
     IMPORTED = 63, RATE_REQUEST = 64, Delivering = 65, AWAITING_MANIFEST = 66, BACKORDER = 67,
     PLANNED_For_PickupOrDelivery = 68, PART_PLANNED_For_PickupOrDelivery = 69, Delivery = 70,
     InWarehouse = 71, Void = 72, Pickup = 73,
-    // Members the callers use that the list above did not hold.
     PickedUp = 74, Available = 75, UNLOADED_ONPALLET = 76
 }

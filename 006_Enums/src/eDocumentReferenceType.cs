@@ -43,6 +43,5 @@ public enum eDocumentReferenceType
     CreditorAutoEFT = Creditor_Payment_AutoEFT,
     // Members the callers use that the list above did not hold.
     Creditor = 32,
-    // Members the callers use that the list above did not hold.
     CashJournal = 33
 }

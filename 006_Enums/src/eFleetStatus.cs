@@ -13,6 +13,5 @@ public enum eFleetStatus
     Sold = 9,
     // Members the callers use that the list above did not hold.
     NotAssigned = 10, NoLongerOnManifest = 11,
-    // Members the callers use that the list above did not hold.
     OnRoad = 12
 }

@@ -1,5 +1,5 @@
 /// <summary>
-/// Runs from 1 to 15 with no gaps; the forecast kinds follow the actual document kinds.
+/// Runs from 1 to 16 with no gaps; the forecast kinds follow the actual document kinds.
 /// </summary>
 public enum eForecastDocumentType
 {
@@ -17,5 +17,5 @@ public enum eForecastDocumentType
     BatchForecastComp = 12,
     DailyAvarageForecast = 13,
     // Members the callers use that the list above did not hold.
-    Product = 14, Stock = 15
+    Product = 14, Stock = 15, CalcStockMovement = 16
 }

@@ -12,6 +12,5 @@ public enum eMasterBatchStatus
     ForecastProposed = 7,
     // Members the callers use that the list above did not hold.
     Forced = 8, Hold = 9, Awaiting_Batch_Cards = 10, PENDING = 11, Ready = 12,
-    // Members the callers use that the list above did not hold.
     EXTRA = 13
 }

@@ -10,5 +10,7 @@ public enum ePackageNumberStatus
     Deconstructed = 5,
     Cancelled = 6,
     // Names the callers use for the members above.
-    FREE = Available, Open = Available
+    FREE = Available, Open = Available,
+    // Members the callers use that the list above did not hold.
+    Tracked = 7
 }

@@ -92,7 +92,6 @@ public enum ePurchaseOrderStatus
     PartReceived    = 6,
     // Members the callers use that the list above did not hold.
     CONFIRMED = 7, PRE_AUTHORISED = 8,
-    // Members the callers use that the list above did not hold.
     AllocatedToHeader = 9
 }
 

@@ -10,7 +10,6 @@ public enum eTransportPackageStatus
     Delivered       = 5,
     // Members the callers use that the list above did not hold.
     OutForDelivery = 6, NotActualDelivered = 7,
-    // Members the callers use that the list above did not hold.
     Open = 8, Empty = 9, Closed = 10, Collected = 11, ReadyForCollection = 12, Staged = 13,
     AllocatedtoManifest = 14
 }

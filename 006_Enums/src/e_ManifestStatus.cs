@@ -15,6 +15,5 @@ public enum e_ManifestStatus
     Created = Proposed, Closed = Completed,
     // Members the callers use that the list above did not hold.
     Loaded = 5, Open = 6, Unclosed = 7, LoadPlan = 8, LIVE = 9, Outbound = 10,
-    // Members the callers use that the list above did not hold.
     Active = 11, Removed = 12
 }

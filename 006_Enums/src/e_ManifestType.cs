@@ -31,6 +31,5 @@ public enum e_ManifestType
     WOAfterCustomerPickup = 35, CustomerPickup = 36, GOB = 37, DestinationDeliveryRun = 38,
     DestinationPickupRun = 39, ProvisionalSignOff = 40, StandardDeparture = 41,
     ProofOfDelivery = 42, Urgent = 43, Outbound = 44, Collection = 45,
-    // Members the callers use that the list above did not hold.
     DeliveryTail = 46, AutoDelivery = 47
 }

@@ -52,7 +52,6 @@ public enum e_TrackingStatus
     BackloadPickupPerformed = 72, DeliveryPerformed = 73, NotPickedUp = 74, InProgress = 75,
     PendingCancellation = 76, PartialCompleted = 77, PartialActive = 78,
     FollowThisIsCreated = 79, FollowThisIsPrinted = 80,
-    // Members the callers use that the list above did not hold.
     Bagging = 81, Palletised = 82, ForSortation = 83, PartDelivered = 84, Received = 85,
     ReturnedToRecipient = 86, ReadyToPick = 87, FIRSTAVAIL = 88,
     TASK_COMPLETED_AWAITING_LOADING = 89, TASK_COMPLETED_AWAITING_RETURN = 90,

@@ -305,7 +305,6 @@ namespace LANTAVIA.Enums
         // Names the callers use for the members above.
         Quote = SalesOrderQuote, RunType_3003_CNPreDeliveryEmailConfirmation = ConsignPreDelivery,
         CreditorPayments = Remittance,
-        // Members the callers use that the list above did not hold.
         Email = 414, Print_LabelReport = 415
     }
 
@@ -398,7 +397,6 @@ namespace LANTAVIA.Enums
         Ready = 11, New_ = 12, readytosend = 13, Readytobesent = 14, NEW_val = 15, Waiting = 16,
         Outstanding = 17, eATD = 18, ImportedSuccessfully = 19, Awaiting = 20, Completed = 21,
         Aborted = 22, Rejected = 23,
-        // Members the callers use that the list above did not hold.
         BAD_ADDRESS = 24, Unread = 25
     }
 

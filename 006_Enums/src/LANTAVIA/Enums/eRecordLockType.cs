@@ -309,7 +309,6 @@ namespace LANTAVIA.Enums
         // Members the callers use that the list above did not hold.
         FMS_JournalHeader = 279, CNID = 280, Cashbook_Imports = 281, Reconciliation = 282,
         MELNEREXReports = 283,
-        // Members the callers use that the list above did not hold.
         ManifestFleet = 284
     }
 }

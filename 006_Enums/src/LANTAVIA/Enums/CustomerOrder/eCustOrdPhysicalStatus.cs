@@ -26,7 +26,7 @@ public enum eCustOrdPhysicalStatus
     Picked_Released_Outstanding = 12, Standby = 13, Unpicked = 14, OpenOriginal = 15,
     Partial_Intransit = 16, Partial_Manifested = 17, InputAtDepot = 18, Allocated = 19,
     PartiallyAllocated = 20, ImportDeferred = 21, Picking = 22, AwaitingPicking = 23,
-    // Members the callers use that the list above did not hold.
     AwaitingTransfer = 24, FullyPresent = 25, PickedAutoComplete = 26, DespatchSingle = 27,
-    WithDD = 28, Completed = 29, Started = 30
+    WithDD = 28, Completed = 29, Started = 30,
+    PARTIALLY_PICKED_IN_QUEUE = 31, AWAITING_STOCK = 32, READY_TO_DESPATCH = 33
 }

@@ -1,0 +1,417 @@
+''' <summary>
+''' Loads, saves and builds the SQL for the freight lines of a consignment, stored in
+''' TMS_ConsignmentLine (or read from TMS_ConsignmentTemplateLine for templates), and the
+''' planning (tracking) records that are created from those lines.
+''' </summary>
+Public Class clsConsignmentLine
+
+#Region "Get and Populate"
+
+    ''' <summary>
+    ''' Reads the lines of the consignment into typConsignment.ConsignmentLines (an empty array when
+    ''' there are none) together with their dangerous goods lines. TMS_CNItemLine, InActual or
+    ''' bIncludeItemLines also load each line's item lines.
+    ''' </summary>
+    Public Shared Function GetConsignmentLines(ByVal typConsignment As cls_TMS_Consignment, ByVal typConnection As IConnectionVars,
+                                               Optional ByVal eTable As EnumConsignmentLineTable = EnumConsignmentLineTable.ConsignmentLine,
+                                               Optional ByVal bIncludeItemLines As Boolean = False) As Boolean
+        Try
+            typConsignment.ConsignmentLines = GetConsignmentLines(typConsignment.ID, typConnection, eTable, bIncludeItemLines)
+            If eTable <> EnumConsignmentLineTable.ConsignmentTemplateLine AndAlso typConsignment.ConsignmentLines.Length > 0 Then
+                clsConsignmentLineDG.PopulateLineDGClasses(typConsignment, typConnection)
+            End If
+            Return True
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            Return False
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Returns the lines of one consignment in ID order; an empty array when there are none or on
+    ''' an error.
+    ''' </summary>
+    Public Shared Function GetConsignmentLines(ByVal lConsignmentID As Long, ByVal typConnection As IConnectionVars,
+                                               ByVal eTable As EnumConsignmentLineTable, ByVal bIncludeItemLines As Boolean) As cls_TMS_ConsignmentLine()
+        Dim lstLines As New List(Of cls_TMS_ConsignmentLine)
+        Try
+            Dim dtsLines As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_TMS_ConsignmentLine(" WHERE L.[ConsignmentID] = " & lConsignmentID, typConnection, eTable))
+            Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsLines)
+                Case TrueFalseErrorType.Error
+                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                Case TrueFalseErrorType.False
+                    Dim bItemLines As Boolean = bIncludeItemLines OrElse eTable = EnumConsignmentLineTable.TMS_CNItemLine OrElse eTable = EnumConsignmentLineTable.InActual
+                    For Each drwLine As DataRow In dtsLines.Tables(0).Rows
+                        Dim typLine As cls_TMS_ConsignmentLine = Populate_TMS_ConsignmentLine(drwLine, typConnection)
+                        If bItemLines AndAlso eTable <> EnumConsignmentLineTable.ConsignmentTemplateLine Then
+                            typLine.CNItemLines = clsCNItemLine.GetTMS_CNItemLineList(" WHERE [ConsignmentLineID] = " & typLine.ID, typConnection)
+                        End If
+                        lstLines.Add(typLine)
+                    Next
+            End Select
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return lstLines.ToArray
+    End Function
+
+    ''' <summary>
+    ''' The lines with their commodity code and description in the current language. sCondition is
+    ''' appended as it stands and names the line table as L.
+    ''' </summary>
+    Public Shared Function GetSQL_TMS_ConsignmentLine(ByVal sCondition As String, ByVal typConnection As IConnectionVars,
+                                                      Optional ByVal eTable As EnumConsignmentLineTable = EnumConsignmentLineTable.ConsignmentLine) As String
+        Dim sSQL As String = ""
+        Try
+            sSQL = " SELECT L.*, "
+            sSQL &= typConnection.chlHandler.GenerateMLFieldStatement("Code", "CommodityParam", "CommodityParam_ML", "CommodityCode")
+            sSQL &= " ISNULL([CommodityParam_ML].[Description], [CommodityParam].[Description]) AS [CommodityDesc] "
+            If eTable = EnumConsignmentLineTable.ConsignmentTemplateLine Then
+                sSQL &= " FROM [TMS_ConsignmentTemplateLine] AS L "
+            Else
+                sSQL &= " FROM [TMS_ConsignmentLine] AS L "
+            End If
+            sSQL &= " LEFT JOIN [Param] AS [CommodityParam] ON L.[CommodityID] = [CommodityParam].[ID] "
+            sSQL &= " LEFT JOIN [Param_ML] AS [CommodityParam_ML] ON [CommodityParam_ML].[ParamID] = [CommodityParam].[ID] "
+            sSQL &= " AND [CommodityParam_ML].[LanguageID] = " & sysInfo.CurrentLanguageID
+            sSQL &= " " & sCondition
+            sSQL &= " ORDER BY L.[ID] "
+        Catch ex As Exception
+            sSQL = "EXEC LogCriticalError '" & System.Reflection.MethodBase.GetCurrentMethod.Name & "'"
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return sSQL
+    End Function
+
+    ''' <summary>
+    ''' Fills a line from one row. Columns the row lacks (the template table holds fewer) and NULLs
+    ''' leave the property at its default.
+    ''' </summary>
+    Public Shared Function Populate_TMS_ConsignmentLine(ByVal drwLine As DataRow, ByVal typConnection As IConnectionVars) As cls_TMS_ConsignmentLine
+        Dim typLine As New cls_TMS_ConsignmentLine
+        Try
+            With typLine
+                .ID = Val(ColumnValue(drwLine, "ID"))
+                .ConsignmentID = Val(ColumnValue(drwLine, "ConsignmentID"))
+                .LineNumber = ColumnValue(drwLine, "LineNumber")
+                .Reference = ColumnValue(drwLine, "Reference")
+                .ProductID = Val(ColumnValue(drwLine, "ProductID"))
+                .Description = ColumnValue(drwLine, "Description")
+                .CommodityID = Val(ColumnValue(drwLine, "CommodityID"))
+                ._CommodityCode = ColumnValue(drwLine, "CommodityCode")
+                ._CommodityDescription = ColumnValue(drwLine, "CommodityDesc")
+                .Items = Val(ColumnValue(drwLine, "Items"))
+                .Pallets = Val(ColumnValue(drwLine, "Pallets"))
+                .PalletTypeID = Val(ColumnValue(drwLine, "PalletTypeID"))
+                .PalletSpaces = Val(ColumnValue(drwLine, "PalletSpaces"))
+                .Weight = Val(ColumnValue(drwLine, "Weight"))
+                .Width = Val(ColumnValue(drwLine, "Width"))
+                .Length = Val(ColumnValue(drwLine, "Length"))
+                .Height = Val(ColumnValue(drwLine, "Height"))
+                .Cubic = Val(ColumnValue(drwLine, "Cubic"))
+                .Density = Val(ColumnValue(drwLine, "Density"))
+                .CubicWeight = Val(ColumnValue(drwLine, "CubicWeight"))
+                .ChargeQuantity = Val(ColumnValue(drwLine, "ChargeQuantity"))
+                .ChargingMethodID = Val(ColumnValue(drwLine, "ChargingMethodID"))
+                .ChargeRate = Val(ColumnValue(drwLine, "ChargeRate"))
+                .ChargeFixedAmt = Val(ColumnValue(drwLine, "ChargeFixedAmt"))
+                .MinChargeAmt = Val(ColumnValue(drwLine, "MinChargeAmt"))
+                .TaxID = Val(ColumnValue(drwLine, "TaxID"))
+                .LineTax = Val(ColumnValue(drwLine, "LineTax"))
+                .LineTotal = Val(ColumnValue(drwLine, "LineTotal"))
+                .Comment = ColumnValue(drwLine, "Comment")
+                .DGClassID = Val(ColumnValue(drwLine, "DGClassID"))
+                .DGSubClassID = Val(ColumnValue(drwLine, "DGSubClassID"))
+                .DGUNIDNumber = ColumnValue(drwLine, "DGUNIDNumber")
+                .DGShippingDesc = ColumnValue(drwLine, "DGShippingDesc")
+                .DGPackGroupID = Val(ColumnValue(drwLine, "DGPackGroupID"))
+                .DGPackTypeDesc = ColumnValue(drwLine, "DGPackTypeDesc")
+                .DGNumberOfPacks = Val(ColumnValue(drwLine, "DGNumberOfPacks"))
+                .DGQty = Val(ColumnValue(drwLine, "DGQty"))
+                .DG_UOMID = Val(ColumnValue(drwLine, "DG_UOMID"))
+                .DGWeightValue = Val(ColumnValue(drwLine, "DGWeightValue"))
+                If ColumnValue(drwLine, "DGWeightType") <> "" Then .DGWeightType = ColumnValue(drwLine, "DGWeightType")
+                .FreightTypeID = Val(ColumnValue(drwLine, "FreightTypeID"))
+                ' Flags may be stored as -1 (VB True) or 1; any non-zero value is Yes.
+                .DGFreightFlag = If(Val(ColumnValue(drwLine, "DGFreightFlag")) <> 0, YesNoType.Yes, YesNoType.No)
+                .LimitedDGQuantityFlag = If(Val(ColumnValue(drwLine, "LimitedDGQuantityFlag")) <> 0, YesNoType.Yes, YesNoType.No)
+                .UOMID = Val(ColumnValue(drwLine, "UOMID"))
+                .ProdAltUOMID = Val(ColumnValue(drwLine, "ProdAltUOMID"))
+                .CustomerOrderLineID = Val(ColumnValue(drwLine, "CustomerOrderLineID"))
+                .StockOrderLineID = Val(ColumnValue(drwLine, "StockOrderLineID"))
+                .PackageTypeID = Val(ColumnValue(drwLine, "PackageTypeID"))
+                .PricedOK = Val(ColumnValue(drwLine, "PricedOK"))
+                .ManualPrice = Val(ColumnValue(drwLine, "ManualPrice"))
+                .UseManualPrice = Val(ColumnValue(drwLine, "UseManualPrice"))
+                .HeightVariesFlag = Val(ColumnValue(drwLine, "HeightVariesFlag"))
+                .WidthVariesFlag = Val(ColumnValue(drwLine, "WidthVariesFlag"))
+                .LengthVariesFlag = Val(ColumnValue(drwLine, "LengthVariesFlag"))
+                .CommodityDetailDesc.Append(ColumnValue(drwLine, "CommodityDetailDesc"))
+                .CalcDescription.Append(ColumnValue(drwLine, "CalcDescription"))
+                ' Without stored declared values, the declared measures start equal to the actual
+                ' ones, as on quote lines.
+                If drwLine.Table.Columns.Contains("DeclaredItems") Then
+                    .DeclaredItems = Val(ColumnValue(drwLine, "DeclaredItems"))
+                    .DeclaredPallets = Val(ColumnValue(drwLine, "DeclaredPallets"))
+                    .DeclaredWeight = Val(ColumnValue(drwLine, "DeclaredWeight"))
+                    .DeclaredWidth = Val(ColumnValue(drwLine, "DeclaredWidth"))
+                    .DeclaredLength = Val(ColumnValue(drwLine, "DeclaredLength"))
+                    .DeclaredHeight = Val(ColumnValue(drwLine, "DeclaredHeight"))
+                    .DeclaredCubic = Val(ColumnValue(drwLine, "DeclaredCubic"))
+                Else
+                    .DeclaredItems = .Items
+                    .DeclaredPallets = .Pallets
+                    .DeclaredWeight = .Weight
+                    .DeclaredWidth = .Width
+                    .DeclaredLength = .Length
+                    .DeclaredHeight = .Height
+                    .DeclaredCubic = .Cubic
+                End If
+            End With
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return typLine
+    End Function
+
+    ''' <summary>
+    ''' The column's value as text; "" when the row has no such column or holds NULL.
+    ''' </summary>
+    Private Shared Function ColumnValue(ByVal drwRow As DataRow, ByVal sColumn As String) As String
+        If Not drwRow.Table.Columns.Contains(sColumn) OrElse IsDBNull(drwRow(sColumn)) Then Return ""
+        Return drwRow(sColumn).ToString
+    End Function
+#End Region
+
+#Region "SQL"
+
+    ''' <summary>
+    ''' The insert of one line. sConsignmentIDSQL, when given, is placed as SQL text in place of the
+    ''' line's ConsignmentID (for example "@ConsignmentID" inside a batch).
+    ''' </summary>
+    Public Shared Function GetSQL_Insert_TMS_ConsignmentLine(ByVal typTMS_ConsignmentLine As cls_TMS_ConsignmentLine, ByVal typConnection As IConnectionVars, Optional ByVal sConsignmentIDSQL As String = "") As String
+        Dim sSQL As String = ""
+        Try
+            With typTMS_ConsignmentLine
+                sSQL = " INSERT INTO [TMS_ConsignmentLine] ( [ConsignmentID] " & ColumnList() & " ) " & vbNewLine
+                sSQL &= " VALUES ( "
+                If sConsignmentIDSQL.Length > 0 Then
+                    sSQL &= " " & sConsignmentIDSQL & " "
+                Else
+                    sSQL &= " " & .ConsignmentID & " "
+                End If
+                sSQL &= ", " & String.Join(", ", ValueList(typTMS_ConsignmentLine, typConnection))
+                sSQL &= " ) " & vbNewLine
+            End With
+        Catch ex As Exception
+            sSQL = "EXEC LogCriticalError '" & System.Reflection.MethodBase.GetCurrentMethod.Name & "'"
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return sSQL
+    End Function
+
+    ''' <summary>
+    ''' Rewrites every stored column of the line, keyed by its ID. ConsignmentID is not changed.
+    ''' </summary>
+    Public Shared Function GetSQL_Update_TMS_ConsignmentLine(ByVal typTMS_ConsignmentLine As cls_TMS_ConsignmentLine, ByVal typConnection As IConnectionVars) As String
+        Dim sSQL As String = ""
+        Try
+            Dim arrColumns() As String = ColumnList().Split(","c).Select(Function(s) s.Trim).Where(Function(s) s <> "").ToArray
+            Dim lstValues As List(Of String) = ValueList(typTMS_ConsignmentLine, typConnection)
+            sSQL = " UPDATE [TMS_ConsignmentLine] SET "
+            For iCol As Integer = 0 To arrColumns.Length - 1
+                sSQL &= If(iCol = 0, " ", ", ") & arrColumns(iCol) & " = " & lstValues(iCol)
+            Next
+            sSQL &= " WHERE [ID] = " & typTMS_ConsignmentLine.ID & vbNewLine
+        Catch ex As Exception
+            sSQL = "EXEC LogCriticalError '" & System.Reflection.MethodBase.GetCurrentMethod.Name & "'"
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return sSQL
+    End Function
+
+    ''' <summary>
+    ''' The stored columns after ConsignmentID, each preceded by a comma. The value list pairs with
+    ''' it by position.
+    ''' </summary>
+    Private Shared Function ColumnList() As String
+        Return ", [LineNumber], [Reference], [ProductID], [Description], [CommodityID], [Items], [Pallets], [PalletTypeID], [PalletSpaces]" &
+               ", [Weight], [Width], [Length], [Height], [Cubic], [Density], [CubicWeight], [ChargeQuantity], [ChargingMethodID], [ChargeRate]" &
+               ", [ChargeFixedAmt], [MinChargeAmt], [TaxID], [LineTax], [LineTotal], [Comment], [DGClassID], [DGSubClassID], [DGUNIDNumber]" &
+               ", [DGShippingDesc], [DGPackGroupID], [DGPackTypeDesc], [DGNumberOfPacks], [DGQty], [DG_UOMID], [DGWeightValue], [DGWeightType]" &
+               ", [FreightTypeID], [DGFreightFlag], [LimitedDGQuantityFlag], [UOMID], [ProdAltUOMID], [CustomerOrderLineID], [StockOrderLineID]" &
+               ", [PackageTypeID], [PricedOK], [ManualPrice], [UseManualPrice], [HeightVariesFlag], [WidthVariesFlag], [LengthVariesFlag]" &
+               ", [CommodityDetailDesc], [CalcDescription], [DeclaredItems], [DeclaredPallets], [DeclaredWeight], [DeclaredWidth]" &
+               ", [DeclaredLength], [DeclaredHeight], [DeclaredCubic] "
+    End Function
+
+    ''' <summary>
+    ''' The values as SQL literals in ColumnList order. Numbers are written with a full stop as
+    ''' decimal separator.
+    ''' </summary>
+    Private Shared Function ValueList(ByVal typLine As cls_TMS_ConsignmentLine, ByVal typConnection As IConnectionVars) As List(Of String)
+        Dim lstValues As New List(Of String)
+        Dim AddText = Sub(sValue As String) lstValues.Add(typConnection.dbcConnector.Str2SQL(If(sValue, "")))
+        Dim AddNum = Sub(oValue As Object) lstValues.Add(Convert.ToString(oValue, Globalization.CultureInfo.InvariantCulture))
+        With typLine
+            AddText(.LineNumber) : AddText(.Reference) : AddNum(.ProductID) : AddText(.Description) : AddNum(.CommodityID)
+            AddNum(.Items) : AddNum(.Pallets) : AddNum(.PalletTypeID) : AddNum(.PalletSpaces)
+            AddNum(.Weight) : AddNum(.Width) : AddNum(.Length) : AddNum(.Height) : AddNum(.Cubic) : AddNum(.Density) : AddNum(.CubicWeight)
+            AddNum(.ChargeQuantity) : AddNum(.ChargingMethodID) : AddNum(.ChargeRate)
+            AddNum(.ChargeFixedAmt) : AddNum(.MinChargeAmt) : AddNum(.TaxID) : AddNum(.LineTax) : AddNum(.LineTotal) : AddText(.Comment)
+            AddNum(.DGClassID) : AddNum(.DGSubClassID) : AddText(.DGUNIDNumber)
+            AddText(.DGShippingDesc) : AddNum(.DGPackGroupID) : AddText(.DGPackTypeDesc) : AddNum(.DGNumberOfPacks) : AddNum(.DGQty) : AddNum(.DG_UOMID)
+            AddNum(.DGWeightValue) : AddText(.DGWeightType)
+            AddNum(.FreightTypeID) : AddNum(CInt(.DGFreightFlag)) : AddNum(CInt(.LimitedDGQuantityFlag)) : AddNum(.UOMID) : AddNum(.ProdAltUOMID)
+            AddNum(.CustomerOrderLineID) : AddNum(.StockOrderLineID)
+            AddNum(.PackageTypeID) : AddNum(CInt(.PricedOK)) : AddNum(.ManualPrice) : AddNum(.UseManualPrice)
+            AddNum(.HeightVariesFlag) : AddNum(.WidthVariesFlag) : AddNum(.LengthVariesFlag)
+            AddText(.CommodityDetailDesc.ToString) : AddText(.CalcDescription.ToString)
+            AddNum(.DeclaredItems) : AddNum(.DeclaredPallets) : AddNum(.DeclaredWeight) : AddNum(.DeclaredWidth)
+            AddNum(.DeclaredLength) : AddNum(.DeclaredHeight) : AddNum(.DeclaredCubic)
+        End With
+        Return lstValues
+    End Function
+
+    Public Shared Function GetSQL_Delete_TMS_ConsignmentLine(ByVal lConsignmentLineID As Long, ByVal typConnection As IConnectionVars) As String
+        Return " DELETE FROM [TMS_ConsignmentLineDG] WHERE [ConsignmentLineID] = " & lConsignmentLineID & vbNewLine &
+               " DELETE FROM [TMS_ConsignmentLine] WHERE [ID] = " & lConsignmentLineID & vbNewLine
+    End Function
+#End Region
+
+#Region "Save"
+
+    ''' <summary>
+    ''' Saves the consignment's lines under typConsignment.ID: new lines are inserted and take their
+    ''' new ID, stored lines are updated, DeletedLines are removed, and each line's dangerous goods
+    ''' lines are saved after it. Statements run through ExecTransaction, inside the caller's
+    ''' transaction when one is open. Nothing to save is success.
+    ''' </summary>
+    Public Shared Function SaveConsignmentLines(ByVal typConsignment As cls_TMS_Consignment, ByVal typConnection As IConnectionVars) As Boolean
+        Try
+            If typConsignment.DeletedLines IsNot Nothing Then
+                For Each lDeletedID As Long In typConsignment.DeletedLines
+                    If lDeletedID > 0 AndAlso Not typConnection.dbcConnector.ExecTransaction(GetSQL_Delete_TMS_ConsignmentLine(lDeletedID, typConnection)) Then Return False
+                Next
+            End If
+
+            If typConsignment.ConsignmentLines Is Nothing Then Return True
+
+            For Each typLine As cls_TMS_ConsignmentLine In typConsignment.ConsignmentLines
+                typLine.ConsignmentID = typConsignment.ID
+                If typLine.ID > 0 Then
+                    If Not typConnection.dbcConnector.ExecTransaction(GetSQL_Update_TMS_ConsignmentLine(typLine, typConnection)) Then Return False
+                Else
+                    If Not typConnection.dbcConnector.ExecTransaction(GetSQL_Insert_TMS_ConsignmentLine(typLine, typConnection)) Then Return False
+                    ' Read straight after its own insert, before any other statement runs.
+                    typLine.ID = typConnection.dbcConnector.Identity()
+                End If
+                If Not clsConsignmentLineDG.SaveConsignmentLineDGs(typLine, typConsignment.ID, typConnection) Then Return False
+            Next
+
+            Return True
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            Return False
+        End Try
+    End Function
+#End Region
+
+#Region "Planning records"
+
+    ''' <summary>
+    ''' A proposed planning record at the consignment's delivery depot (location type Depot). For a
+    ''' split consignment one record per item line (of typLine only when its ID is set), otherwise
+    ''' one record for the whole consignment. bProposed marks the record proposed in; otherwise it
+    ''' is recorded as actually in.
+    ''' </summary>
+    Public Shared Function GetSQL_CreateDepotRecord(ByVal typConsignment As cls_TMS_Consignment, ByVal typLine As cls_TMS_ConsignmentLine,
+                                                    ByVal typConnection As IConnectionVars, ByVal bIsSplit As Boolean, ByVal bProposed As Boolean) As String
+        Dim sSQL As String = ""
+        Try
+            Dim lLocationTypeID As Long = clsParamVar.GetID(typConnection, "TRACKING_LOCATION", CInt(e_LocationReferenceType.Depot), ReturnTypes.NumField1, False)
+            Dim lStatusID As Long = clsParamVar.GetID(typConnection, "TRACKING_STATUS", CInt(If(bProposed, e_TrackingStatus.Proposed, e_TrackingStatus.eAtDepot)), ReturnTypes.NumField1, False)
+            Dim sFlags As String = If(bProposed, "1, 0", "0, 1")
+
+            sSQL = " INSERT INTO [TMS_ConsignmentPlanning] ([ConsignmentID], [CNItemLineID], [LocationReferenceTypeID], [LocationReferenceID], [StatusID]"
+            sSQL &= ", [InProposedFlag], [InActualFlag], [OutProposedFlag], [OutActualFlag], [LastMovementDate] ) " & vbNewLine
+            If bIsSplit Then
+                sSQL &= " SELECT L.[ConsignmentID], I.[ID], " & lLocationTypeID & ", " & typConsignment.DeliveryDepotID & ", " & lStatusID
+                sSQL &= ", " & sFlags & ", 0, 0, GetDate() " & vbNewLine
+                sSQL &= " FROM [TMS_CNItemLine] AS I INNER JOIN [TMS_ConsignmentLine] AS L ON L.[ID] = I.[ConsignmentLineID] " & vbNewLine
+                sSQL &= " WHERE L.[ConsignmentID] = " & typConsignment.ID
+                If typLine IsNot Nothing AndAlso typLine.ID > 0 Then sSQL &= " AND L.[ID] = " & typLine.ID
+                sSQL &= vbNewLine
+            Else
+                sSQL &= " VALUES ( " & typConsignment.ID & ", 0, " & lLocationTypeID & ", " & typConsignment.DeliveryDepotID & ", " & lStatusID
+                sSQL &= ", " & sFlags & ", 0, 0, GetDate() ) " & vbNewLine
+            End If
+        Catch ex As Exception
+            sSQL = "EXEC LogCriticalError '" & System.Reflection.MethodBase.GetCurrentMethod.Name & "'"
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return sSQL
+    End Function
+
+    ''' <summary>
+    ''' Records the consignment as arrived at its destination depot (typConsignment.DeliveryDepotID,
+    ''' location type Depot, status AtDepot): one actual record per item line ID given, or one
+    ''' for the whole consignment when the list is empty.
+    ''' </summary>
+    Public Shared Function GetSQL_CreateDestinationRecord(ByVal typConsignment As cls_TMS_Consignment, ByVal lstCNItemLineIDs As List(Of Long), ByVal typConnection As IConnectionVars) As String
+        Dim sSQL As String = ""
+        Try
+            Dim lLocationTypeID As Long = clsParamVar.GetID(typConnection, "TRACKING_LOCATION", CInt(e_LocationReferenceType.Depot), ReturnTypes.NumField1, False)
+            Dim lStatusID As Long = clsParamVar.GetID(typConnection, "TRACKING_STATUS", CInt(e_TrackingStatus.eAtDepot), ReturnTypes.NumField1, False)
+            Dim lstIDs As New List(Of Long)
+            If lstCNItemLineIDs IsNot Nothing Then lstIDs.AddRange(lstCNItemLineIDs)
+            If lstIDs.Count = 0 Then lstIDs.Add(0)
+
+            For Each lCNItemLineID As Long In lstIDs
+                sSQL &= " INSERT INTO [TMS_ConsignmentPlanning] ([ConsignmentID], [CNItemLineID], [LocationReferenceTypeID], [LocationReferenceID], [StatusID]"
+                sSQL &= ", [InProposedFlag], [InActualFlag], [OutProposedFlag], [OutActualFlag], [LastMovementDate] ) "
+                sSQL &= " VALUES ( " & typConsignment.ID & ", " & lCNItemLineID & ", " & lLocationTypeID & ", " & typConsignment.DeliveryDepotID
+                sSQL &= ", " & lStatusID & ", 0, 1, 0, 0, GetDate() ) " & vbNewLine
+            Next
+        Catch ex As Exception
+            sSQL = "EXEC LogCriticalError '" & System.Reflection.MethodBase.GetCurrentMethod.Name & "'"
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return sSQL
+    End Function
+
+    ''' <summary>
+    ''' The first planning records of a container booking: for each container line of the
+    ''' consignment (of typLine's item lines only, when typLine has an ID) a proposed record at the
+    ''' pickup depot and one at the delivery depot, keyed by the container's item line.
+    ''' </summary>
+    Public Shared Function GetSQL_InsertInitialPlanning(ByVal typConsignment As cls_TMS_Consignment, ByVal typLine As cls_TMS_ConsignmentLine, ByVal typConnection As IConnectionVars) As String
+        Dim sSQL As String = ""
+        Try
+            Dim lDepotTypeID As Long = clsParamVar.GetID(typConnection, "TRACKING_LOCATION", CInt(e_LocationReferenceType.Depot), ReturnTypes.NumField1, False)
+            Dim lStatusID As Long = clsParamVar.GetID(typConnection, "TRACKING_STATUS", CInt(e_TrackingStatus.Proposed), ReturnTypes.NumField1, False)
+            Dim lstItemLineIDs As New List(Of Long)
+            If typLine IsNot Nothing AndAlso typLine.ID > 0 Then
+                lstItemLineIDs.AddRange(typLine.CNItemLines.Select(Function(x) x.ID))
+            End If
+
+            If typConsignment.ContainerLines IsNot Nothing Then
+                For Each typContainer As cls_TMS_ConsignmentContainer In typConsignment.ContainerLines
+                    If lstItemLineIDs.Count > 0 AndAlso Not lstItemLineIDs.Contains(typContainer.CNItemLineID) Then Continue For
+                    For Each lLocation() As Long In {New Long() {lDepotTypeID, typConsignment.PickupDepotID}, New Long() {lDepotTypeID, typConsignment.DeliveryDepotID}}
+                        sSQL &= " INSERT INTO [TMS_ConsignmentPlanning] ([ConsignmentID], [CNItemLineID], [LocationReferenceTypeID], [LocationReferenceID], [StatusID]"
+                        sSQL &= ", [InProposedFlag], [InActualFlag], [OutProposedFlag], [OutActualFlag], [LastMovementDate] ) "
+                        sSQL &= " VALUES ( " & typConsignment.ID & ", " & typContainer.CNItemLineID & ", " & lLocation(0) & ", " & lLocation(1)
+                        sSQL &= ", " & lStatusID & ", 1, 0, 0, 0, GetDate() ) " & vbNewLine
+                    Next
+                Next
+            End If
+        Catch ex As Exception
+            sSQL = "EXEC LogCriticalError '" & System.Reflection.MethodBase.GetCurrentMethod.Name & "'"
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return sSQL
+    End Function
+#End Region
+
+End Class
