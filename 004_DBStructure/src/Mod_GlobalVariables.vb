@@ -144,12 +144,12 @@ Public Module Mod_GlobalVariables
             ' TestingMode becomes True only when LIVE_MODE reads as 0. Val turns a blank or
             ' non-numeric value into 0, so "abc" keeps testing mode, while "1" ends it. Once
             ' False, later calls leave at the check above.
-            clsTestingMode.TestingMode = Val(typConnection.prmParameters.GetParamID("SYS_PREFERENCES", SearchParam_Types.SEARCHPARAM_STRING, "LIVE_MODE", SearchParam_SortByTypes.SORT_STRING_PARAMVALUE)) = 0
+            clsTestingMode.TestingMode = Val(clsParamVar.GetValue(typConnection, "SYS_PREFERENCES", ReturnTypes.Code, "LIVE_MODE", ReturnTypes.TextField1, False, False)) = 0
             Dim senderEmail As String = ""
             Dim receiverEmail As String = ""
 
-            senderEmail = clsParamVar.GetValue(typConnection, "SYS_PREFERENCES", ReturnTypes.Code, "TEST_EMAIL_SENDER", ReturnTypes.ID, False, False).Trim
-            receiverEmail = clsParamVar.GetValue(typConnection, "SYS_PREFERENCES", ReturnTypes.Code, "TEST_EMAIL_RECEIVER", ReturnTypes.ID, False, False).Trim
+            senderEmail = clsParamVar.GetValue(typConnection, "SYS_PREFERENCES", ReturnTypes.Code, "TEST_EMAIL_SENDER", ReturnTypes.TextField1, False, False).Trim
+            receiverEmail = clsParamVar.GetValue(typConnection, "SYS_PREFERENCES", ReturnTypes.Code, "TEST_EMAIL_RECEIVER", ReturnTypes.TextField1, False, False).Trim
 
             ' Blank parameters keep the sender and receiver already set.
             If Not senderEmail = "" Then
@@ -160,14 +160,14 @@ Public Module Mod_GlobalVariables
             End If
             ' Only the SMS receiver honours bForceReloadParam. A blank value falls back to the
             ' parameter's description.
-            clsTestingMode.SMSReceiver = clsParamVar.GetValue(typConnection, "SYS_PREFERENCES", ReturnTypes.Code, "TEST_SMS_RECEIVER", ReturnTypes.ID, bForceReloadParam, False).Trim
+            clsTestingMode.SMSReceiver = clsParamVar.GetValue(typConnection, "SYS_PREFERENCES", ReturnTypes.Code, "TEST_SMS_RECEIVER", ReturnTypes.TextField1, bForceReloadParam, False).Trim
             If String.IsNullOrEmpty(clsTestingMode.SMSReceiver) Then
                 clsTestingMode.SMSReceiver = clsParamVar.GetValue(typConnection, "SYS_PREFERENCES", ReturnTypes.Code, "TEST_SMS_RECEIVER", ReturnTypes.Description, bForceReloadParam, False).Trim
             End If
             Dim strColour As String = ""
             ' Green is used when TEST_SERVER_INFO_COLOUR is blank.
             Dim foreColour As Color = Color.Green
-            strColour = clsParamVar.GetValue(typConnection, "SYS_PREFERENCES", ReturnTypes.Code, "TEST_SERVER_INFO_COLOUR", ReturnTypes.ID, False, False).Trim
+            strColour = clsParamVar.GetValue(typConnection, "SYS_PREFERENCES", ReturnTypes.Code, "TEST_SERVER_INFO_COLOUR", ReturnTypes.TextField1, False, False).Trim
             If Not strColour = "" Then
                 foreColour = clsCommonFunctions.GetColour(strColour, typConnection)
             End If

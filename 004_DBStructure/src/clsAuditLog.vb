@@ -103,17 +103,22 @@ Public Class clsAuditLog
 
     ''' <summary>
     ''' One line "Name: old -> new" for each public property whose value differs between the
-    ''' two objects (the same entity before and after an edit). sPrefix goes before each name.
+    ''' two objects (the same entity before and after an edit), leaving out the properties named
+    ''' in sIgnoreFields (comma separated), as clsCommonFunctions.EqualClassValues does.
     ''' </summary>
     Public Shared Function GetComparisonResult(ByVal oOriginal As Object,
                                                ByVal oCurrent As Object,
                                                ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars,
-                                               ByVal sPrefix As String) As String
+                                               ByVal sIgnoreFields As String) As String
         Dim sbResult As New System.Text.StringBuilder
         Try
             If oCurrent Is Nothing Then Return ""
+            Dim lstIgnore As New List(Of String)
+            For Each sField As String In If(sIgnoreFields, "").Split(","c)
+                If sField.Trim <> "" Then lstIgnore.Add(sField.Trim.ToUpper)
+            Next
             For Each pInfo As System.Reflection.PropertyInfo In oCurrent.GetType.GetProperties(System.Reflection.BindingFlags.Public Or System.Reflection.BindingFlags.Instance)
-                If Not pInfo.CanRead OrElse pInfo.GetIndexParameters.Length > 0 Then Continue For
+                If Not pInfo.CanRead OrElse pInfo.GetIndexParameters.Length > 0 OrElse lstIgnore.Contains(pInfo.Name.ToUpper) Then Continue For
                 Dim oNew As Object = pInfo.GetValue(oCurrent, Nothing)
                 Dim oOld As Object = Nothing
                 If oOriginal IsNot Nothing AndAlso pInfo.DeclaringType.IsInstanceOfType(oOriginal) Then oOld = pInfo.GetValue(oOriginal, Nothing)
@@ -122,7 +127,7 @@ Public Class clsAuditLog
                 Dim sOld As String = If(oOld Is Nothing, "", oOld.ToString)
                 Dim sNew As String = If(oNew Is Nothing, "", oNew.ToString)
                 If sOld <> sNew Then
-                    sbResult.AppendLine(sPrefix & pInfo.Name & ": " & sOld & " -> " & sNew)
+                    sbResult.AppendLine(pInfo.Name & ": " & sOld & " -> " & sNew)
                 End If
             Next
         Catch ex As Exception

@@ -307,7 +307,7 @@ Public Class clsAutoManifest
                         ' are skipped unless they are auto delivery.
                         If conDetails.OnManifestID > 0 AndAlso Not conDetails.PickupDepotID = conDetails.DeliveryDepotID Then
                             Dim typMan As LANTAVIA.Entities.cls_TMS_Manifest = clsTMS_Manifest.GetTMS_Manifest(conDetails.OnManifestID, typConnection)
-                            If (typMan._StatusNumeric = e_statusType.Manifest_Confirmed Or typMan._StatusNumeric = e_statusType.Manifest_DepotReceipt) _
+                            If (typMan._StatusNumeric = e_ManifestStatus.InTransit Or typMan._StatusNumeric = e_ManifestStatus.Arrived) _
                                 And typMan.ToDepotID = conDetails.DeliveryDepotID Then
                                 If conDetails.AutoDelivery = True Then
                                     ' start of cns89162 - if consignment is auto delivery then  

@@ -135,4 +135,82 @@ Partial Public Class clsBatchCard
         Return rval
     End Function
 
+#Region "Batch card record"
+
+    ''' <summary>
+    ''' The batch card select (alias BC) with its product's code and descriptions and its UOM
+    ''' code; sCondition (" WHERE ...") names the card's columns through BC.
+    ''' </summary>
+    Public Shared Function GetSQL_VALLATRO_BatchCard(ByVal typConnection As IConnectionVars, Optional ByVal sCondition As String = "") As String
+        Dim sSQL As String = " SELECT BC.*, PRD.[Code] AS [_ProductCode], PRD.[Description] AS [_ProductDesc], PRD.[ShortDescription] AS [_ProductShortDesc], UOM.[Code] AS [_UOMCode] "
+        sSQL &= " FROM [VALLATRO_BatchCard] BC "
+        sSQL &= " LEFT JOIN [Product] PRD ON PRD.[ID] = BC.[ProductID] "
+        sSQL &= " LEFT JOIN [ProdAltUOM] UOM ON UOM.[ID] = BC.[UOMID] "
+        Return sSQL & " " & sCondition
+    End Function
+
+    ''' <summary>
+    ''' A batch card (an empty one when not found) with its formula work centre when
+    ''' bLoadWorkCentre, and its finished products and formula work centre when bLoadDetails. The
+    ''' _Orig/_Old fields keep the loaded status, warehouse, quantity and dates for the update.
+    ''' </summary>
+    Public Shared Function GetVALLATRO_BatchCard(ByVal lBatchCardID As Long, ByVal typConnection As IConnectionVars, Optional ByVal bLoadDetails As Boolean = False, Optional ByVal bLoadWorkCentre As Boolean = False) As cls_VALLATRO_BatchCard
+        Dim typBatchCard As New cls_VALLATRO_BatchCard
+        Try
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_VALLATRO_BatchCard(typConnection, " WHERE BC.[ID] = " & lBatchCardID))
+            Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
+                Case TrueFalseErrorType.Error
+                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                Case TrueFalseErrorType.False
+                    Dim dtrRow As DataRow = dtsDataset.Tables(0).Rows(0)
+                    For Each dtcColumn As DataColumn In dtrRow.Table.Columns
+                        Dim prpField As System.Reflection.PropertyInfo = GetType(cls_VALLATRO_BatchCard).GetProperty(dtcColumn.ColumnName)
+                        If prpField Is Nothing OrElse Not prpField.CanWrite OrElse IsDBNull(dtrRow(dtcColumn)) Then Continue For
+                        If prpField.PropertyType.IsEnum Then
+                            prpField.SetValue(typBatchCard, [Enum].ToObject(prpField.PropertyType, CInt(dtrRow(dtcColumn))))
+                        ElseIf prpField.PropertyType.IsPrimitive OrElse prpField.PropertyType Is GetType(String) OrElse prpField.PropertyType Is GetType(Date) OrElse prpField.PropertyType Is GetType(Decimal) Then
+                            prpField.SetValue(typBatchCard, Convert.ChangeType(dtrRow(dtcColumn), prpField.PropertyType, Globalization.CultureInfo.InvariantCulture))
+                        End If
+                    Next
+                    typBatchCard._OrigStatusID = typBatchCard.StatusID
+                    typBatchCard._OrigWarehouseID = typBatchCard.WarehouseID
+                    typBatchCard._OldQuantity = CDec(typBatchCard.Quantity)
+                    typBatchCard._OldQtyCompleted = typBatchCard.QtyCompleted
+                    typBatchCard._OldScheduledDate = typBatchCard.ScheduledDate
+                    typBatchCard._OrigBatchNumber = typBatchCard.BatchNumber
+                    If bLoadDetails OrElse bLoadWorkCentre Then
+                        typBatchCard.FMWorkCentre = clsFMWorkCentre.GetVALLATRO_FMWorkCentre(typBatchCard.FMWorkCentreID, typConnection, True)
+                    End If
+                    If bLoadDetails Then
+                        Dim dtvProducts As New DataView(typConnection.dbcConnector.GetDataSet(clsBatchCardProduct.GetSQL_VALLATRO_BatchCardProduct(typConnection, " WHERE [BatchCardID] = " & typBatchCard.ID)).Tables(0))
+                        For iRow As Integer = 0 To dtvProducts.Count - 1
+                            typBatchCard.FinishedProducts.Add(clsBatchCardProduct.Populate_VALLATRO_BatchCardProduct(dtvProducts, typConnection, iRow))
+                        Next
+                    End If
+            End Select
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return typBatchCard
+    End Function
+
+    ''' <summary>
+    ''' Takes the card's outstanding finished products off the warehouse's (forecast) on-order
+    ''' quantities, in the caller's transaction.
+    ''' </summary>
+    Public Shared Function RollbackCommitments(ByVal lBatchCardID As Long, ByVal lWarehouseID As Long, ByVal bWasForecast As Boolean, ByVal typConnection As IConnectionVars) As Boolean
+        Return typConnection.dbcConnector.ExecTransaction(clsBatchCardProduct.GetSQL_RollbackOnOrderQty(lBatchCardID, bWasForecast, typConnection))
+    End Function
+
+    ''' <summary>
+    ''' Puts the card's outstanding finished products on order again (after RollbackCommitments),
+    ''' with the completed quantities recounted first, in the caller's transaction.
+    ''' </summary>
+    Public Shared Function ReApplyCommittments(ByVal lBatchCardID As Long, ByVal bIsForecast As Boolean, ByVal lWarehouseID As Long, ByVal typConnection As IConnectionVars) As Boolean
+        If Not typConnection.dbcConnector.ExecTransaction(clsBatchCardProduct.GetSQL_UpdateCompletedQty(lBatchCardID, typConnection)) Then Return False
+        Return typConnection.dbcConnector.ExecTransaction(clsBatchCardProduct.GetSQL_UpdateOnOrderQty(lBatchCardID, bIsForecast, typConnection))
+    End Function
+
+#End Region
+
 End Class

@@ -115,9 +115,9 @@ Partial Public Class clsCommonFunctions
                 ' Standard LANTAVIA Forms Print method only accepts the ReportItem and the Output Destination. To prevent
                 ' any other print methods from handling the reporting in a different way a PrintFormID is used to skip
                 ' the standard methods and go straight to the print method
-                rptForm = New clsLANTAVIAForms(typConnection:=typConnection, eReportItem:=eReportItem, eDestination:=eDestination, lDefaultPrintFormID:=lPrintFormID)
+                rptForm = New clsLANTAVIAForms(typConnection:=typConnection, eReportItem:=eReportItem, eDestination:=eDestination, lPrintFormID:=lPrintFormID)
             ElseIf eDestination = Enums.enumLANTAVIAFormsOutputDestination.Printer And Not lPrintFormID = 0 Then
-                rptForm = New clsLANTAVIAForms(typConnection:=typConnection, eReportItem:=eReportItem, eDestination:=eDestination, lDefaultPrintFormID:=lPrintFormID)
+                rptForm = New clsLANTAVIAForms(typConnection:=typConnection, eReportItem:=eReportItem, eDestination:=eDestination, lPrintFormID:=lPrintFormID)
             Else
                 rptForm = New clsLANTAVIAForms(typConnection:=typConnection, eReportItem:=eReportItem, eDestination:=eDestination)
             End If

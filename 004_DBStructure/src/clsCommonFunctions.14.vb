@@ -233,7 +233,7 @@ Partial Public Class clsCommonFunctions
 	''' <param name="iLineNumber">Automatically added by the compiler: Line number the call is happening from</param>
 	''' <param name="sMemberName">Automatically added by the compiler: Method name the call is happening from</param>
 	''' <remarks>Compile with conditional compilation constant DEBUG</remarks>
-	Public Shared Sub DebugWriteline(ByVal sMessage As String,
+	Public Shared Sub DebugWriteline(ByVal Optional sMessage As String = "",
 									 <System.Runtime.CompilerServices.CallerFilePath> ByVal Optional sFilePath As String = Nothing,
 									 <System.Runtime.CompilerServices.CallerLineNumber> ByVal Optional iLineNumber As Integer = 0,
 									 <System.Runtime.CompilerServices.CallerMemberName> ByVal Optional sMemberName As String = Nothing)
@@ -241,6 +241,12 @@ Partial Public Class clsCommonFunctions
 		' Debug.WriteLine only compiles into DEBUG builds. The caller file, line and member are
 		' accepted but not written.
 		Debug.WriteLine("The message is: " & sMessage)
+	End Sub
+	''' <summary>
+	''' Writes a debug message naming the procedure it comes from.
+	''' </summary>
+	Public Shared Sub DebugWriteline(ByVal sMessage As String, ByVal sSubName As String)
+		Debug.WriteLine("The message is: " & sSubName & ": " & sMessage)
 	End Sub
 	''' <summary>
 	''' Writes a debug message to the Debug Log table
@@ -311,7 +317,7 @@ Partial Public Class clsCommonFunctions
 			' message".
 			sWrite = String.Format("{0} @ {1} - {2} ({3}), Sub {4}: {5}", Environment.MachineName, Now, sFilePath, iLineNumber, sMemberName, sMessage)
 			' FileMode.Append creates the file if it is missing and otherwise adds to its end.
-			Using outputFile As New IO.StreamWriter(IO.File.Open(sLogToFilename, FileMode.Append))
+			Using outputFile As New StreamWriter(File.Open(sLogToFilename, FileMode.Append))
 				outputFile.WriteLine(sWrite)
 			End Using
 

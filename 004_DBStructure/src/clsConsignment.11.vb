@@ -89,7 +89,7 @@ Partial Public Class clsConsignment
             Dim typCopy As ICSFORMS.CopyDetail
 
             'Only use multi copy printing when the consignment defaults say the system uses it.
-            If get__typConsignmentDefaults(typConnection).GetValue_DefaultValue("CN_MULTIPLECOPIES") = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.ID) Then
+            If _typConsignmentDefaults(typConnection).GetValue_DefaultValue("CN_MULTIPLECOPIES") = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.ID) Then
 
                 dataSetCopies = typConnection.prmParameters.GetParamDataset("CONSIGNMENT_COPIES", True, True)
                 If typConnection.dbcConnector.DatasetIsEmpty(dataSetCopies) = TrueFalseErrorType.Err_Occured Then

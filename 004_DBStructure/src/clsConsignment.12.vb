@@ -120,6 +120,90 @@ Partial Public Class clsConsignment : Implements iGetDetails
   End Function
 #End Region
 
+#Region " Status and charge updates "
+
+  ''' <summary>
+  ''' Sets the consignment's operational and financial status. eConsignOperStatus.NoChange, and
+  ''' eConsignFinStatus NoChange, None, NA and NotApplicable, leave that status as it is; so does a
+  ''' status with no CONSIGN_OPER_STATUS / CONSIGN_FIN_STATUS entry. bSetActualDeliveryDate also
+  ''' stamps ActualDeliveryDate with dtmStatusDate (now when it is not set), and lLastUserID above -1
+  ''' stamps LastUserID. With bWithinTxn the statement runs in the caller's open transaction.
+  ''' </summary>
+  Public Shared Function UpdateConsigmmentStatus(ByVal lConsignmentID As Long, ByVal eOperStatus As eConsignOperStatus, ByVal typConnection As IConnectionVars,
+                                                 ByVal eFinStatus As eConsignFinStatus, Optional ByVal bWithinTxn As Boolean = False,
+                                                 Optional ByVal bSetActualDeliveryDate As Boolean = False, Optional ByVal dtmStatusDate As Date = Nothing,
+                                                 Optional ByVal lLastUserID As Long = -1) As Boolean
+    Try
+      Dim lstSet As New List(Of String)
+      Dim htParameters As New Hashtable From {{"@ID", lConsignmentID}}
+      If eOperStatus <> eConsignOperStatus.NoChange Then
+        Dim lOperStatusID As Long = clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", CInt(eOperStatus), ReturnTypes.NumField1, False)
+        If lOperStatusID > 0 Then lstSet.Add("PhysicalStatusID = @PhysicalStatusID") : htParameters.Add("@PhysicalStatusID", lOperStatusID)
+      End If
+      Select Case eFinStatus
+        Case eConsignFinStatus.NoChange, eConsignFinStatus.None, eConsignFinStatus.NA, eConsignFinStatus.NotApplicable
+        Case Else
+          Dim lFinStatusID As Long = clsParamVar.GetID(typConnection, "CONSIGN_FIN_STATUS", CInt(eFinStatus), ReturnTypes.NumField1, False)
+          If lFinStatusID > 0 Then lstSet.Add("FinancialStatusID = @FinancialStatusID") : htParameters.Add("@FinancialStatusID", lFinStatusID)
+      End Select
+      If bSetActualDeliveryDate Then
+        lstSet.Add("ActualDeliveryDate = @ActualDeliveryDate")
+        htParameters.Add("@ActualDeliveryDate", If(dtmStatusDate = Date.MinValue, Date.Now, dtmStatusDate))
+      End If
+      If lLastUserID > -1 Then lstSet.Add("LastUserID = @LastUserID") : htParameters.Add("@LastUserID", lLastUserID)
+      If lstSet.Count = 0 Then Return True
+
+      Dim sSQL As String = "UPDATE TMS_Consignment SET " & String.Join(", ", lstSet) & ", LastUpdated = GetDate() WHERE ID = @ID"
+      Dim bIsOK As Boolean
+      If bWithinTxn Then
+        bIsOK = typConnection.dbcConnector.ExecTransaction(sSQL, htParameters)
+      Else
+        bIsOK = typConnection.dbcConnector.ExecSQL(sSQL, htParameters)
+      End If
+      If Not bIsOK Then typConnection.chlHandler.Err_Handler(Reflection.MethodInfo.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+      Return bIsOK
+    Catch excError As Exception
+      typConnection.chlHandler.Err_Handler(Reflection.MethodInfo.GetCurrentMethod.Name, excError, MsgBoxStyle.Critical)
+      Return False
+    End Try
+  End Function
+
+  ''' <summary>
+  ''' Adds (ynIsAdd Yes) or removes the extra charge whose pricing code has the given internal code
+  ''' on the consignment. A charge already there is not added twice; with no such charge defined
+  ''' there is nothing to do. The consignment must be repriced afterwards to price the line.
+  ''' </summary>
+  Public Shared Function AddRemoveConsignmentExtraCharge(ByVal lConsignmentID As Long, ByVal eCharge As enumInternalPricingCode, ByVal ynIsAdd As YesNoType,
+                                                         ByVal typConnection As IConnectionVars) As Boolean
+    Try
+      Dim lPricingCodeID As Long = clsPricingCode.GetPricingCodeID(eCharge, typConnection)
+      If lPricingCodeID <= 0 Then Return True
+      Dim typCharge As cls_ExtraCharge = clsTransportPricing_ExtraCharges_Cache.GetCharge("PricingCodePID = " & lPricingCodeID & " AND Active = 1", typConnection)
+      If typCharge.ID <= 0 Then Return True
+
+      Dim htParameters As New Hashtable From {{"@ConsignmentID", lConsignmentID}, {"@ChargeID", typCharge.ID}}
+      If ynIsAdd <> YesNoType.Yes Then
+        Return typConnection.dbcConnector.ExecSQL("DELETE FROM TMS_ConsignmentExtraCharges WHERE ConsignmentID = @ConsignmentID AND ChargeID = @ChargeID", htParameters)
+      End If
+
+      Dim dtsExisting As DataSet = typConnection.dbcConnector.GetDataSet("SELECT ID FROM TMS_ConsignmentExtraCharges WHERE ConsignmentID = " & lConsignmentID & " AND ChargeID = " & typCharge.ID)
+      Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsExisting)
+        Case TrueFalseErrorType.False
+          Return True
+        Case TrueFalseErrorType.Error
+          typConnection.chlHandler.Err_Handler(Reflection.MethodInfo.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+          Return False
+      End Select
+      Dim typLine As New cls_TMS_ConsignmentExtraCharges With {.ConsignmentID = lConsignmentID, .ChargeID = typCharge.ID, .Description = typCharge.Description,
+                                                               .Quantity = 1, .GLAccountID = typCharge.GLAccountID}
+      Return clsConsignmentExtraCharge.SaveNewConsignmentExtraChargeLine(typLine, typConnection)
+    Catch excError As Exception
+      typConnection.chlHandler.Err_Handler(Reflection.MethodInfo.GetCurrentMethod.Name, excError, MsgBoxStyle.Critical)
+      Return False
+    End Try
+  End Function
+#End Region
+
   ''' <summary>
   ''' Lines and extra charges are loaded onto the consignment before pricing, and the priced result
   ''' is then saved. Errors are reported rather than rethrown.
@@ -290,5 +374,88 @@ Partial Public Class clsConsignment : Implements iGetDetails
       typConnection.chlHandler.Err_Handler(Reflection.MethodInfo.GetCurrentMethod.Name, excError, MsgBoxStyle.Critical)
     End Try
   End Function
+
+#Region " Delivery and pricing details "
+
+  ''' <summary>
+  ''' Delivers an auto-delivery consignment at the depot it arrived at: a destination record for the
+  ''' item lines given (for the whole consignment without item lines), then the Delivered status.
+  ''' A consignment already delivered is left as it is. Runs in the caller's open transaction.
+  ''' </summary>
+  Public Shared Function DeliverAutoConsignment(ByVal lstCNItemLineIDs As List(Of Long), ByVal lConsignmentID As Long, ByVal bHasCNItem As Boolean, ByVal lDepotID As Long,
+                                                ByVal lPhysicalStatusID As Long, ByVal typConnection As IConnectionVars) As Boolean
+    Try
+      If lPhysicalStatusID = clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", CInt(eConsignOperStatus.Delivered), ReturnTypes.NumField1, False) Then Return True
+      Dim lstItems As List(Of Long) = If(bHasCNItem, lstCNItemLineIDs.Where(Function(x) x > 0).ToList, New List(Of Long))
+      Dim sSQL As String = clsConsignmentLine.GetSQL_CreateDestinationRecord(New cls_TMS_Consignment With {.ID = lConsignmentID, .DeliveryDepotID = lDepotID}, lstItems, typConnection)
+      If Not typConnection.dbcConnector.ExecTransaction(sSQL) Then Return False
+      Return UpdateConsigmmentStatus(lConsignmentID, eConsignOperStatus.Delivered, typConnection, eConsignFinStatus.NoChange, True, True, Date.Now, -1)
+    Catch excError As Exception
+      typConnection.chlHandler.Err_Handler(Reflection.MethodInfo.GetCurrentMethod.Name, excError, MsgBoxStyle.Critical)
+      Return False
+    End Try
+  End Function
+
+  ''' <summary>
+  ''' The price calculation of the consignment as it stands now, one note per line of text: the
+  ''' consignment is priced again on a copy (nothing is saved) and the notes of the consignment,
+  ''' its lines and its extra charges are returned.
+  ''' </summary>
+  Public Shared Function GetConsignmentCharges(ByVal typConsignment As cls_TMS_Consignment, ByVal typConnection As IConnectionVars) As String
+    Dim sbCharges As New StringBuilder
+    Try
+      Dim typCopy As cls_TMS_Consignment = DirectCast(typConsignment.Clone, cls_TMS_Consignment)
+      DirectCast(New clsConsignmentPricing(typConnection), IConsignmentPricingInterface).Calculate(typCopy)
+      If typCopy.ConsignmentCalcDescription IsNot Nothing Then sbCharges.AppendLine(typCopy.ConsignmentCalcDescription.ToString.TrimEnd)
+      For Each typLine As cls_TMS_ConsignmentLine In typCopy.ConsignmentLines
+        sbCharges.AppendLine(typLine.CalcDescription.ToString.TrimEnd)
+      Next
+      If typCopy.ExtraChargeCalcDescription IsNot Nothing Then sbCharges.AppendLine(typCopy.ExtraChargeCalcDescription.ToString.TrimEnd)
+    Catch excError As Exception
+      typConnection.chlHandler.Err_Handler(Reflection.MethodInfo.GetCurrentMethod.Name, excError, MsgBoxStyle.Critical)
+    End Try
+    Return sbCharges.ToString
+  End Function
+
+  ''' <summary>
+  ''' Marks the consignment as requiring a pre-delivery when its receiver asks for pre-delivery
+  ''' confirmation.
+  ''' </summary>
+  Public Shared Sub SetConsignmentPreDeliveryFlag(ByVal typConsignment As cls_TMS_Consignment, ByVal typConnection As IConnectionVars)
+    Try
+      If typConsignment.ReceiverID <= 0 Then Return
+      Dim dtsReceiver As DataSet = typConnection.dbcConnector.GetDataSet("SELECT PreDeliveryConfirmation FROM SenderReceiver WHERE ID = " & typConsignment.ReceiverID)
+      If typConnection.dbcConnector.DatasetIsEmpty(dtsReceiver) = TrueFalseErrorType.False AndAlso Val(dtsReceiver.Tables(0).Rows(0)(0).ToString) = YesNoType.Yes Then
+        typConsignment.RequiresPreDelivery = YesNoType.Yes
+      End If
+    Catch excError As Exception
+      typConnection.chlHandler.Err_Handler(Reflection.MethodInfo.GetCurrentMethod.Name, excError, MsgBoxStyle.Critical)
+    End Try
+  End Sub
+
+  ''' <summary>
+  ''' The IDs of the consignment's planning records that are not yet in, not out and not proposed
+  ''' out: the delivery legs still to be planned. No rows or a query error give an empty list.
+  ''' </summary>
+  Public Shared Function GetOutstandingConsignDeliveryRecords(ByVal lConsignmentID As Long, ByVal typConnection As IConnectionVars) As List(Of Long)
+    Dim lstIDs As New List(Of Long)
+    Try
+      Dim dtsRecords As DataSet = typConnection.dbcConnector.GetDataSet("SELECT ID FROM TMS_ConsignmentPlanning WHERE ConsignmentID = " & lConsignmentID &
+                                                                       " AND InActualFlag = 0 AND OutActualFlag = 0 AND OutProposedFlag = 0")
+      Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsRecords)
+        Case TrueFalseErrorType.False
+          For Each drwRecord As DataRow In dtsRecords.Tables(0).Rows
+            lstIDs.Add(CLng(drwRecord("ID")))
+          Next
+        Case TrueFalseErrorType.Error
+          typConnection.chlHandler.Err_Handler(Reflection.MethodInfo.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+      End Select
+    Catch excError As Exception
+      typConnection.chlHandler.Err_Handler(Reflection.MethodInfo.GetCurrentMethod.Name, excError, MsgBoxStyle.Critical)
+    End Try
+    Return lstIDs
+  End Function
+#End Region
+
 
 End Class

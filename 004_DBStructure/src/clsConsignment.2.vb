@@ -53,15 +53,15 @@ Partial Public Class clsConsignment
             Dim bIsOK As Boolean
             Dim sSQLQuery As String = ""
 
-            Dim bAssignCommonNumber As Boolean = (clsClientPreferences.GetClientPrefDefaultID(sPreferenceName:="CONS_USE_COMMON_NUMBER",
-                                                                                           typConnectionVars:=typConnection) = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.ID))
+            Dim bAssignCommonNumber As Boolean = (clsClientPreferences.GetClientPrefDefaultID(sClientPrefName:="CONS_USE_COMMON_NUMBER",
+                                                                                           typConnection:=typConnection) = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.ID))
 
 
-            Dim bUseSubcontractorNumbers As Boolean = (clsClientPreferences.GetClientPrefDefaultID(sPreferenceName:="CONS_USE_SUBCONTRACTOR_NUMBER",
-                                                                                                   typConnectionVars:=typConnection) = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.ID))
+            Dim bUseSubcontractorNumbers As Boolean = (clsClientPreferences.GetClientPrefDefaultID(sClientPrefName:="CONS_USE_SUBCONTRACTOR_NUMBER",
+                                                                                                   typConnection:=typConnection) = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.ID))
 
 
-            Dim bAllowPreDeliveries As Boolean = (clsClientPreferences.GetClientPrefDefaultID(sPreferenceName:="USE_CONSIGN_PRE_DELIV", typConnectionVars:=typConnection) = clsYesNoVar.Yes(typConnectionVars:=typConnection))
+            Dim bAllowPreDeliveries As Boolean = (clsClientPreferences.GetClientPrefDefaultID(sClientPrefName:="USE_CONSIGN_PRE_DELIV", typConnection:=typConnection) = clsYesNoVar.Yes(typConnectionVars:=typConnection))
 
             With typConsignment
 
@@ -139,7 +139,7 @@ Partial Public Class clsConsignment
                     ' the same batch can refer to it.
                     sSQLQuery += " SET @ConsignmentID = " & typConsignment.ID & vbCrLf
 
-                    sSQLQuery += clsConsignmentCost.GetSQL_Save_TMS_ConsignmentCost(typConsignment, , typConnection)
+                    sSQLQuery += clsConsignmentCost.GetSQL_Save_TMS_ConsignmentCost(typConsignment, False, typConnection)
                     bIsOK = typConnection.dbcConnector.ExecTransaction(sSQLQuery)
                 End If
 
@@ -178,16 +178,16 @@ Partial Public Class clsConsignment
                                         ' Use subcontractor number range if defined.
 
                                         ' Retrieve subcontractor record
-                                        Dim typSubcontractor As cls_TMS_Subcontractor = clsSubcontractor.GetSubcontractor(SubcontractorID:=typConsignment.SubcontractorID,
-                                                                                                                      typConnectionVars:=typConnection)
+                                        Dim typSubcontractor As cls_TMS_Subcontractor = clsSubcontractor.GetSubcontractor(typConsignment.SubcontractorID,
+                                                                                                                      typConnection)
 
                                         ' Generate number from given subcontractor number range
                                         sSQLQuery += " SET @ConsignmentNo = " &
-                                                     "(" & clsCommonFunctions.GetSQL_GenerateNumber(lNo:=typSubcontractor.ConnoteNumberStartAt,
-                                                                                                    sTable:="TMS_Consignment",
-                                                                                                    sField:="Consignment_Number",
-                                                                                                    typConnectionVars:=typConnection,
-                                                                                                    iLimit:=typSubcontractor.ConnoteNumberLength,
+                                                     "(" & clsCommonFunctions.GetSQL_GenerateNumber(lStartingNo:=typSubcontractor.ConnoteNumberStartAt,
+                                                                                                    sTableName:="TMS_Consignment",
+                                                                                                    sFieldName:="Consignment_Number",
+                                                                                                    typConnection:=typConnection,
+                                                                                                    iNumberLength:=typSubcontractor.ConnoteNumberLength,
                                                                                                     sPrefix:=typSubcontractor.ConnotePrefix,
                                                                                                     sSuffix:=typSubcontractor.ConnoteSuffix) & ")" & vbCrLf
                                     Else
@@ -216,7 +216,7 @@ Partial Public Class clsConsignment
                     If bIsOK Then
                         ' The number is read back from the database because the generated
                         ' value exists only on the server.
-                        .Consignment_Number = clsConsignment.GetConsignmentNo(.ID, typConnectionVars:=typConnection)
+                        .Consignment_Number = clsConsignment.GetConsignmentNo(.ID, typConnection)
                         If typConsignment._DefaultReference Then
                             .Consignment_Reference = typConsignment.Consignment_Number
                         End If
@@ -265,7 +265,7 @@ Partial Public Class clsConsignment
                         typRevenue.ConsignmentID = typConsignment.ID
                     Next
 
-                    bIsOK = clsConsignmentRevenue.SaveTMS_ConsignmentRevenueList(typRevenuelist:=typConsignment.RevenueLines,
+                    bIsOK = clsConsignmentRevenue.SaveTMS_ConsignmentRevenueList(lstTMS_ConsignmentRevenue:=typConsignment.RevenueLines,
                                                                                  typConnection:=typConnection)
 
                 End If
@@ -290,13 +290,13 @@ Partial Public Class clsConsignment
                     If .AutoPickup = YesNoType.No _
                     AndAlso (.PhysicalStatusID = lRES Or .PhysicalStatusID = lPC) Then
                         ' Added sms sending
-                        clsSendSMS.CreateConsignmentCreatedSMSLog(lTypConnection:=typConnection, lConsignmentID:=.ID, lEntryType:=0)
+                        clsSendSMS.CreateConsignmentCreatedSMSLog(typConnection, .ID, 0, True)
                     End If
 
                     If .AutoDelivery = YesNoType.No _
                     AndAlso .PhysicalStatusID = lPC Then
                         ' Added sms sending
-                        clsSendSMS.CreateConsignmentCreatedSMSLog(lTypConnection:=typConnection, lConsignmentID:=.ID, lEntryType:=1)
+                        clsSendSMS.CreateConsignmentCreatedSMSLog(typConnection, .ID, 1, True)
                     End If
                 End If
 
@@ -311,7 +311,7 @@ Partial Public Class clsConsignment
 
                 If bIsOK Then
                     ' Create audit log entry if booking/consignment successfully saved
-                    AuditLog(ENumAuditLog_SourceName.TMS_Consignment, EnumAuditLog_Action.INSERT, .ID, "Consignment No: " & .Consignment_Number, typConnection)
+                    clsAuditLog.AuditLog(ENumAuditLog_SourceName.TMS_Consignment, EnumAuditLog_Action.INSERT, .ID, "Consignment No: " & .Consignment_Number, typConnection)
                 End If
 
                 ' The commit or rollback happens only when this method began the transaction.
@@ -440,7 +440,7 @@ Partial Public Class clsConsignment
                     Next
                     bIsOK = clsConsignmentRevenue.SaveTMS_ConsignmentRevenueList(.RevenueLines, typConnection)
                 End If
-                If bIsOK Then AuditLog(ENumAuditLog_SourceName.TMS_Consignment, EnumAuditLog_Action.UPDATE, .ID, "Consignment No: " & .Consignment_Number, typConnection)
+                If bIsOK Then clsAuditLog.AuditLog(ENumAuditLog_SourceName.TMS_Consignment, EnumAuditLog_Action.UPDATE, .ID, "Consignment No: " & .Consignment_Number, typConnection)
             End With
 
             If Not bUseTransaction Then
@@ -647,12 +647,12 @@ Partial Public Class clsConsignment
                                                            bIsNoteFromBarcode:=False, bDisregardTrackingStatus:=False, lServiceVariationID:=0)
 
             ' Added event creation
-            clsEvent.CreateAddToManifestEvents(lManifestID, typConsignment.ID, 0, lstLinkedConsignmentPlanningIDs, e_ManifestType.PICKUP, typConnection)
+            clsEvent.CreateAddToManifestEvents(lManifestID, typConsignment.ID, 0, lstLinkedConsignmentPlanningIDs, e_ManifestType.PICKUP, typConnection, True)
 
             If bUpdateCurrentLocation Then
                 ' Transit Pickup and Delivery Events for Consignment or its items
-                clsEvent.CreateInTransitEventsForManifestPickups(lManifestID:=lManifestID, lConsignmentID:=typConsignment.ID, lSummaryConsignID:=0, typConnection:=typConnection)
-                clsEvent.CreateInTransitEventsForManifestDeliveries(lManifestID:=lManifestID, lConsignmentID:=typConsignment.ID, lSummaryConsignID:=0, typConnection:=typConnection)
+                clsEvent.CreateInTransitEventsForManifestPickups(lManifestID:=lManifestID, lConsignmentID:=typConsignment.ID, lTransportPackageID:=0, typConnection:=typConnection, bWithinTransaction:=True)
+                clsEvent.CreateInTransitEventsForManifestDeliveries(lManifestID:=lManifestID, lConsignmentID:=typConsignment.ID, lTransportPackageID:=0, typConnection:=typConnection, bWithinTransaction:=True)
             End If
 
 
@@ -670,7 +670,7 @@ Partial Public Class clsConsignment
                 bOK = clsTMS_Manifest.SetConsignmentToManifest(0, lstLinkedConsignmentPlanningIDs, lManifestID, 0, e_ManifestType.DELIVERY, New clsTrackingParams(typConnectionVars:=typConnection), typConnection, True)
 
                 ' Added event creation
-                clsEvent.CreateAddToManifestEvents(lManifestID, typConsignment.ID, 0, lstLinkedConsignmentPlanningIDs, e_ManifestType.DELIVERY, typConnection)
+                clsEvent.CreateAddToManifestEvents(lManifestID, typConsignment.ID, 0, lstLinkedConsignmentPlanningIDs, e_ManifestType.DELIVERY, typConnection, True)
 
             End If
 

@@ -292,7 +292,7 @@ Partial Public Class clsConsignment : Implements AdvancedTextBox.iGetDetails
                         PopulateDebtor(tmpConsign, typConnection)
 
                         ' populate transport mode
-                        SetTransportMode(tmpConsign, tmpConsign.TransportModeID, typConnection)
+                        PopulateTransportMode(tmpConsign, tmpConsign.TransportModeID, typConnection)
                         'populate dhcOnfwzone
                         PopulateSubcontractorZone(tmpConsign, tmpConsign.SubcontractorID, tmpConsign.ReceiverAddressID, typConnection)
                         ' Both subcontractor lookups key on SubcontractorID as read from the row.

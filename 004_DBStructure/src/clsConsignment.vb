@@ -206,7 +206,7 @@ Partial Public Class clsConsignment
                         Call clsConsignment.PopulateDebtor(typConsignment, typConnection)
 
                         'Add in sorting of the transport mode into mode first then the priority.
-                        Call clsConsignment.SetTransportMode(typConsignment, typConsignment.TransportModeID, typConnection)
+                        Call clsConsignment.PopulateTransportMode(typConsignment, typConsignment.TransportModeID, typConnection)
 
                         ' Uses the SubcontractorID and ReceiverAddressID already set by
                         ' Populate_TMS_Consignment. This call must stay after that population

@@ -386,8 +386,8 @@ Public Class clsCreateNotification
                             typConnection.chlHandler.LogError(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.chlHandler.GetMLMessage("clsCreateNotification_1",
                                                                        clsParamVar.GetValue(typConnection,
                                                                                             "EXPORT_MAILING_TYPE",
-                                                                                            resultType:=ReturnTypes.NumField1,
-                                                                                            value:=eEmailAndExportType)))
+                                                                                            ReturnTypes.NumField1,
+                                                                                            CInt(eEmailAndExportType), ReturnTypes.Description)))
                             Return False
                         End If
                     End If
@@ -521,7 +521,7 @@ Public Class clsCreateNotification
             For Each typRecipient As cls_NotificationRecipient In lstRecipients
                 typRecipient.DebtorID = lDebtorID
                 typRecipient.SenderReceiverID = lSenderReceiverID
-                typRecipient.Sent = eNotificationRecipientSent.NotSent
+                typRecipient.Sent = YesNoType.No
                 typRecipient.NotificationID = lNotificationID
             Next
 

@@ -444,4 +444,179 @@ Partial Public Class clsCustomerOrder
 
     End Function
 
+#Region "Get / Update"
+
+    ''' <summary>
+    ''' The order with this ID (a blank order, ID 0, when there is none). Unless bHeaderOnly, its
+    ''' principal and customer, destination address, charge type and warehouse state are loaded
+    ''' too; lines and charges are loaded by their own classes.
+    ''' </summary>
+    Public Shared Function GetCustomerOrder(ByVal lCustomerOrderID As Long, ByVal typConnection As IConnectionVars, Optional ByVal bHeaderOnly As Boolean = False) As cls_CustomerOrder
+        Return GetCustomerOrder(" WHERE [ID] = " & lCustomerOrderID, typConnection, bHeaderOnly)
+    End Function
+
+    ''' <summary>
+    ''' The first order sSearchClause (with its own WHERE) selects; a blank order when none does.
+    ''' </summary>
+    Public Shared Function GetCustomerOrder(ByVal sSearchClause As String, ByVal typConnection As IConnectionVars, Optional ByVal bHeaderOnly As Boolean = False) As cls_CustomerOrder
+        Dim typCustomerOrder As New cls_CustomerOrder
+        Try
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_CustomerOrder(typConnection, sSearchClause))
+            Dim lstOrders As List(Of cls_CustomerOrder) = Populate_CustomerOrderList(dtsDataset, typConnection)
+            If lstOrders.Count = 0 Then Return typCustomerOrder
+            typCustomerOrder = lstOrders(0)
+            If Not bHeaderOnly Then
+                typCustomerOrder.Principal = clsPrincipal.GetPrincipal(typConnection, typCustomerOrder.PrincipalID, True)
+                typCustomerOrder.Customer = clsDebtor.GetDebtor(typCustomerOrder.CustomerID, typConnection, True)
+                clsAddress.GetAddress(typConnection, typCustomerOrder.DestinationAddressID, typCustomerOrder.DestinationAddress)
+                PopulateChargeType(typCustomerOrder, typConnection)
+                PopulateWarehouse(typCustomerOrder, typConnection)
+            End If
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return typCustomerOrder
+    End Function
+
+    ''' <summary>
+    ''' The order with its details, lines (with their batch lines) and extra charges, as pricing
+    ''' and saving need it. ID 0 when the order or its lines could not be loaded.
+    ''' </summary>
+    Public Shared Function GetCustomerOrderAllDetails(ByVal lCustomerOrderID As Long, ByVal typConnection As IConnectionVars) As cls_CustomerOrder
+        Dim typCustomerOrder As cls_CustomerOrder = GetCustomerOrder(lCustomerOrderID, typConnection, False)
+        Try
+            If typCustomerOrder.ID = 0 Then Return typCustomerOrder
+            Dim dtsLines As DataSet = clsCustomerOrderLine.GetCustomerLines(typCustomerOrder, typConnection, False)
+            Dim dtsBatchLines As DataSet = clsCustomerOrderBatchDetail.GetCustomerOrderBatchDetails(typCustomerOrder, typConnection)
+            If Not clsCustomerOrderLine.PopulateOrderLines(typCustomerOrder, dtsLines, dtsBatchLines, typConnection) Then
+                typCustomerOrder.ID = 0
+                Return typCustomerOrder
+            End If
+            clsCustomerOrderExtraCharges.GetCustomerExtraChargesDataset(typCustomerOrder, typConnection)
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            typCustomerOrder.ID = 0
+        End Try
+        Return typCustomerOrder
+    End Function
+
+    ''' <summary>
+    ''' Sets the order's parent warehouse and whether its warehouse (or this principal's stock in
+    ''' it) is in stocktake.
+    ''' </summary>
+    Public Shared Sub PopulateWarehouse(ByVal typCustomerOrder As cls_CustomerOrder, ByVal typConnection As IConnectionVars)
+        Try
+            typCustomerOrder._WarehouseInStocktake = False
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet("SELECT InStocktake, ParentWarehouseID FROM WMS_Warehouse WHERE ID = " & typCustomerOrder.WarehouseID)
+            Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
+                Case TrueFalseErrorType._Error
+                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
+                Case TrueFalseErrorType._False
+                    typCustomerOrder._WarehouseInStocktake = (Val(dtsDataset.Tables(0).Rows(0).Item("InStocktake").ToString) = YesNoType.Yes)
+                    typCustomerOrder._ParentWarehouseID = CLng(Val(dtsDataset.Tables(0).Rows(0).Item("ParentWarehouseID").ToString))
+            End Select
+            If Not typCustomerOrder._WarehouseInStocktake Then
+                typCustomerOrder._WarehouseInStocktake = clsStocktake.WarehousePrincipal_InStockTake(typCustomerOrder.WarehouseID, typCustomerOrder.PrincipalID, typConnection)
+            End If
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+    End Sub
+
+    ''' <summary>The order's OperationalStatusID (0 when there is no such order).</summary>
+    Public Shared Function GetCustomerOrderStatus(ByVal lCustomerOrderID As Long, ByVal typConnection As IConnectionVars) As Long
+        Try
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet("SELECT OperationalStatusID FROM CustomerOrder WHERE ID = " & lCustomerOrderID)
+            Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
+                Case TrueFalseErrorType._Error
+                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
+                Case TrueFalseErrorType._False
+                    Return CLng(Val(dtsDataset.Tables(0).Rows(0).Item("OperationalStatusID").ToString))
+            End Select
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return 0
+    End Function
+
+    ''' <summary>
+    ''' Saves the order as one unit of work: its destination address (unless bFinancialOnly), the
+    ''' header, its lines (unless bFinancialOnly) and extra charges, then, with bDespatchOrder, the
+    ''' despatch (stock transactions and levels, DespatchOrder). It begins and commits its own
+    ''' transaction unless bWithinTxn, where the caller owns it. Each step runs only while the ones
+    ''' before succeeded; False on any failure (reported unless bSilent).
+    ''' </summary>
+    Public Shared Function UpdateCustomerOrder(ByVal typCustomerOrder As cls_CustomerOrder, ByVal bDespatchOrder As Boolean, ByVal bFinancialOnly As Boolean,
+                                               ByVal typConnection As IConnectionVars, ByVal typRePriceConsignment As IRepriceConsignment,
+                                               Optional ByVal bWithinTxn As Boolean = False, Optional ByVal bSilent As Boolean = False,
+                                               Optional ByVal bFromServer As Boolean = False, Optional ByVal sAuditText As String = "") As Boolean
+        Dim bSave As Boolean = True
+        Try
+            If Not bWithinTxn Then typConnection.dbcConnector.BeginTransaction()
+
+            If Not bFinancialOnly Then
+                typCustomerOrder.DestinationAddressID = clsAddress.SaveAddress(typCustomerOrder.DestinationAddress, typConnection)
+                bSave = (typCustomerOrder.DestinationAddressID > -1)
+            End If
+            If bSave Then bSave = typConnection.dbcConnector.ExecTransaction(GetSQL_Update_CustomerOrder(typCustomerOrder, typConnection))
+            If bSave AndAlso Not bFinancialOnly Then bSave = clsCustomerOrderLine.SaveCustomerOrderLines(typCustomerOrder, typConnection)
+            If bSave Then bSave = clsCustomerOrderExtraCharges.SaveCustomerOrderExtraCharges(typCustomerOrder, typConnection)
+            If bSave AndAlso bDespatchOrder Then bSave = DespatchOrder(typCustomerOrder, typConnection, bFromServer)
+
+            If Not bWithinTxn Then
+                If bSave Then bSave = typConnection.dbcConnector.CommitTransaction()
+                If Not bSave Then
+                    typConnection.dbcConnector.RollbackTransaction()
+                    If Not bSilent AndAlso typConnection.dbcConnector.GetErrorException IsNot Nothing Then
+                        typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
+                    End If
+                End If
+            End If
+            If bSave Then typCustomerOrder._OrigOperationalStatusID = typCustomerOrder.OperationalStatusID
+        Catch ex As Exception
+            If Not bWithinTxn Then typConnection.dbcConnector.RollbackTransaction()
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            bSave = False
+        End Try
+        Return bSave
+    End Function
+
+    ''' <summary>
+    ''' Adds to the order's PackageLines each package its lines' batch lines name, once each.
+    ''' </summary>
+    Public Shared Function PopulateCustomerOrderBatches(ByVal typCustomerOrder As cls_CustomerOrder, ByVal typConnection As IConnectionVars) As Boolean
+        Try
+            For Each typLine As cls_CustomerOrderLine In typCustomerOrder.CustomerOrderLines
+                For Each typBatch As cls_CustomerOrderBatchDetail In typLine.BatchDetailLines
+                    If typBatch.PackageID > 0 AndAlso Not typCustomerOrder.PackageLines.Exists(Function(typPackage) typPackage.PackageID = typBatch.PackageID) Then
+                        typCustomerOrder.PackageLines.Add(New cls_CustomerOrderPackage With {.PackageID = typBatch.PackageID})
+                    End If
+                Next
+            Next
+            Return True
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return False
+    End Function
+
+    ''' <summary>Loads the order's shipment details into CustomerOrderShipmentDetails.</summary>
+    Public Shared Sub GetOrderShipmentDetails(ByVal typCustomerOrder As cls_CustomerOrder, ByVal typConnection As IConnectionVars)
+        clsCustomerOrderShipmentDetail.PopulateOrderShipmentDetails(typCustomerOrder, clsCustomerOrderShipmentDetail.GetCustomerOrderShipmentDetails(typCustomerOrder, typConnection), typConnection)
+    End Sub
+
+    ''' <summary>The order's total number of items: the sum of its lines' ordered quantities.</summary>
+    Public Shared Function GetTotalItems(ByVal typCustomerOrder As cls_CustomerOrder, ByVal typConnection As IConnectionVars) As Integer
+        Try
+            If typCustomerOrder.CustomerOrderLines Is Nothing Then Return 0
+            Return CInt(typCustomerOrder.CustomerOrderLines.Sum(Function(typLine) typLine.QtyOrdered))
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return 0
+    End Function
+
+#End Region
+
+
 End Class

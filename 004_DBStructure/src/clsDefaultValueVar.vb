@@ -11,6 +11,11 @@ Public Class clsDefaultValueVar
     ' Key is DB Name: Client Preference Group Name, Collection is the datatable of prefs, LastUpdate is last check against db, FailedToLoadPrefs is a flag indicating we should reimport
     ' NOTE, this is using a concurrent dictionary that supports multitasking speedups in any future  application changes.  Any mulithreading learning/understanding is available in solution that we 
     ' avoid shared variables
+    ''' <summary>
+    ''' The MANIFEST group's setting that turns tracking of transport packages on.
+    ''' </summary>
+    Public Const Default_Manifest_TRACK_TRANSPORT_PACKAGES As String = "TRACK_TRANSPORT_PACKAGES"
+
     Private Class cls_CachedPrefs
         ''' <summary>
         ''' Nothing when FailedToLoadPrefs is True.
@@ -184,7 +189,7 @@ Public Class clsDefaultValueVar
     ''' <param name="eReturnField">Is either the "Default ID" (of default value selected) or "Active" which is either a 0 or 1, 0 is not active and 1 is active</param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Function GetValue(ByVal sCode As String, ByVal eReturnField As LANTAVIA.Enums.EnumReturnValue) As String
+    Public Function GetValue(ByVal sCode As String, Optional ByVal eReturnField As LANTAVIA.Enums.EnumReturnValue = LANTAVIA.Enums.EnumReturnValue.DefaultValue) As String
 
         'Returns the Preference stored in the database, or an empty string if no preference has been given yet.
 

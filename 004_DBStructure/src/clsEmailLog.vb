@@ -612,12 +612,12 @@ Public Class clsEmailLog
                         ' a WMS invoice or WMS consignment listing line passes the current list to
                         ' GetPODInvoiceAttachments, and lstAttachments is replaced by what comes
                         ' back.
-                        If lFileType = eFileTypes.WMS_Invoice And bPODInvoice = True Then
+                        If lFileType = eInvoiceRunType.WMS_Invoice And bPODInvoice = True Then
                             'Just passing the fact that a connoteAndInv doc. is attached, doesn't matter which one
                             lstAttachments = clsEmail_ConsignmentPOD.GetPODInvoiceAttachments(.RefID, sOutputFolder, lstAttachments, _typConnection, lFileType)
                         End If
 
-                        If lFileType = eFileTypes.WMS_ConsignmentListing And bPODInvoice = True Then
+                        If lFileType = eInvoiceRunType.ConsignmentInvoice And bPODInvoice = True Then
                             'Just passing the fact that a connoteAndInv doc. is attached, doesn't matter which one
                             lstAttachments = clsEmail_ConsignmentPOD.GetPODInvoiceAttachments(.RefID, sOutputFolder, lstAttachments, _typConnection, lFileType)
                         End If
@@ -2727,7 +2727,7 @@ Public Class clsEmailLog
                 Dim sSenderReceiverCode As String = ""
                 ' The sender/receiver code only labels the line through RefNo. If it stays empty,
                 ' the log is still written with a blank RefNo.
-                clsCommonFunctions.GetDetail(typConsignPreDeliv.SenderReceiverID, sSenderReceiverCode, , , , , , , , _typConnection.chlHandler)
+                clsCommonFunctions.GetDetail(typConsignPreDeliv.SenderReceiverID, sSenderReceiverCode, "", AdvancedTextBox.eSearchField.ID, "SenderReceiver", "Code", "Name", False, "", _typConnection.chlHandler)
 
                 EmailPConsignPreDelivery = CreateEmailLog(LANTAVIA.Enums.EnumEmailLogRunType.ConsignmentPreDelivery, typConsignPreDeliv.ID, _typConnection, LANTAVIA.Enums.EnumEmailLogDetailRunType.ConsignPreDelivery, sSenderReceiverCode, , , , bWithinTxn)
 

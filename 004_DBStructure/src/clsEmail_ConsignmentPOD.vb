@@ -356,7 +356,7 @@ Public Class clsEmail_ConsignmentPOD
 
             ' For accrual runs, consignments are found through the sales order lines of the order
             ' held in the invoice header's numfield1 instead of through InvoiceID.
-            If eMyInvoiceRunType = EnumMyInvoiceRunTypes.Accrual Then
+            If eMyInvoiceRunType = eInvoiceRunType.Accrual Then
                 sQuery = "SELECT CNH.PODImageFilename, CNH.Consignment_Number, CNH.ID AS ConsignmentID FROM FMS_InvoiceHeader as IVH "
                 sQuery &= " join SalesOrderLine SOL on SOL.SalesOrderID =  IVH.numfield1"
                 sQuery &= " join TMS_Consignment CNH on CNH.ID = SOL.ConsignmentID "

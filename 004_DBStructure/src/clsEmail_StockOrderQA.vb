@@ -30,7 +30,7 @@ Public Class clsEmail_StockOrderQA
             If clsEmailTemplate.ValidateEmailTemplate(typEmailTemplate, typConnection) = False Then Exit Try
 
             Dim iReceiverReferenceTypeeNum As Long = typEmailTemplate._ReceiverReferenceTypeeNum
-            Dim typEmailExportToMailReceiver As cls_Parameter_Value = clsParamVar.GetClass(typConnection, "EXPORT_MAILING_TYPE", ReturnTypes.NumField1, enumEmailAndExportType, False)
+            Dim typEmailExportToMailReceiver As cls_Param = clsParamVar.GetClass(typConnection, "EXPORT_MAILING_TYPE", ReturnTypes.NumField1, enumEmailAndExportType, False)
             ' When flag field 6 of this type's EXPORT_MAILING_TYPE parameter is 1, receivers come
             ' straight from the document. Otherwise they are found through the document's receiver
             ' reference, and a reference of 0 or less leaves the list empty.

@@ -51,7 +51,7 @@ Partial Public Class clsImport
             Dim blnLoadData As Boolean = PopulateRowToPricingParcel(drRowOfImportData, orgPriceParcel, typPCVar)
             ' A failed populate is only logged. The parcel is still cloned and added.
             If Not blnLoadData Then
-                DebugWriteline(sErrorPrefix & sErrorPrefix & " PopulateRowToPricingParcel failed")
+                clsCommonFunctions.DebugWriteline(sErrorPrefix & sErrorPrefix & " PopulateRowToPricingParcel failed")
             End If
             If orgPriceParcel IsNot Nothing Then
                 'Clone and append the class. This cannot function by reference, must add a copy into the pricing parcel list
@@ -96,7 +96,7 @@ Partial Public Class clsImport
             sSQLRun = ""
             For Each ph In lstPricingHeaders
                 If ph.typPricingHeader._PricingCodeEnum = 1003 Then
-                    DebugWriteline("Tracing DESTUFF")
+                    clsCommonFunctions.DebugWriteline("Tracing DESTUFF")
                 End If
                 Dim typPricing As New LANTAVIA.Entities.cls_Pricing()
                 typPricing.Pricing = ph.typPricingHeader.Clone
@@ -148,7 +148,7 @@ Partial Public Class clsImport
                 ' threshold would batch several statements, separated by newlines, into one
                 ' ExecSQL call.
                 If ctr = 1 Then
-                    DebugWriteline(sSQLRun)
+                    clsCommonFunctions.DebugWriteline(sSQLRun)
                     blnHasCommitTrans = _typConnection.dbcConnector.ExecSQL(sSQLRun)
                     If blnHasCommitTrans = False Then Exit For
                     ctr = 0
@@ -157,7 +157,7 @@ Partial Public Class clsImport
                 ProgressIncrement()
             Next
             If sSQLRun <> "" And blnHasCommitTrans = True Then
-                DebugWriteline(sSQLRun)
+                clsCommonFunctions.DebugWriteline(sSQLRun)
                 blnHasCommitTrans = _typConnection.dbcConnector.ExecSQL(sSQLRun)
             End If
             ' A failed run always returns False, even when the rollback itself succeeds.

@@ -238,6 +238,13 @@ Partial Public Class clsImport
                 Return InColumnName
             End Get
         End Property
+        ''' <summary>The column type the column is mapped to (Unknown when none).</summary>
+        Public ReadOnly Property Type As enumImportTemplateColumnType
+            Get
+                If ColumnType IsNot Nothing Then Return ColumnType.Type
+                Return enumImportTemplateColumnType.Unknown
+            End Get
+        End Property
         Public ReadOnly Property XLSColumnDesc As String
             Get
                 If ColumnType IsNot Nothing Then Return ColumnType.Description

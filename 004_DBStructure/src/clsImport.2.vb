@@ -314,7 +314,7 @@ Partial Public Class clsImport
                 End If
             End If
             'Hide all the columns not required in the display
-            ViewAllColumns(gdvImportedData) = bShowAllFileColumns
+            ViewAllFileColumns(gdvImportedData) = bShowAllFileColumns
             ViewWorkingColumns(gdvImportedData) = bShowWorkingColumns
 
             grdImportedData.EndUpdate()
@@ -383,7 +383,7 @@ Partial Public Class clsImport
             gdvImportedData.Columns(_sErrDescColumnName).Width = gdvImportedData.Columns(_sErrDescColumnName).GetBestWidth
 
             'Format the error condition ON the colour for the row
-            fcCondition = GetExpressionCondition(_sErrDescColumnName & " <>'' ", _clErrorRowBackColour, Color.Empty, _typConnection, True)
+            fcCondition = clsCommonFunctions.GetExpressionCondition(_sErrDescColumnName & " <>'' ", _clErrorRowBackColour, Color.Empty, _typConnection, True)
             'Add any format conditions (at the moment only ONE is being set...  error row flag
             gdvImportedData.FormatConditions.Add(fcCondition)
             'Add condition to the legend
@@ -403,7 +403,7 @@ Partial Public Class clsImport
                             ' its product-code working column is non-zero. Only the first
                             ' ProductCode template map is used. An empty working name adds neither
                             ' this condition nor its legend.
-                            fcCondition = GetExpressionCondition(_sErrDescColumnName & " ='' AND " & sProductCodeWorkingColName & " <> 0 ", _clRecordInRowExistsColour, Color.Empty, _typConnection, True)
+                            fcCondition = clsCommonFunctions.GetExpressionCondition(_sErrDescColumnName & " ='' AND " & sProductCodeWorkingColName & " <> 0 ", _clRecordInRowExistsColour, Color.Empty, _typConnection, True)
                             'Add the "record exists" format condition
                             gdvImportedData.FormatConditions.Add(fcCondition)
                             'Add condition to the legend

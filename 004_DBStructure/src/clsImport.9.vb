@@ -25,7 +25,7 @@ Partial Public Class clsImport
 			Dim decTaxCalcMarginError As Decimal
 			Dim decGrossByTaxRateXGSTRate As Decimal
 			Dim decNettAmount As Decimal
-			Dim blnAutoInvoiceNo As Boolean = (CInt(Val(clsDefValCredInvoice.GetValue(sFieldName:="AUTO_CREDITORINVOICENO"))) = clsYesNoVar.GetValue(_typConnection, YesNoType.YES))
+			Dim blnAutoInvoiceNo As Boolean = (CInt(Val(clsDefValCredInvoice.GetValue("AUTO_CREDITORINVOICENO", EnumReturnValue.DefaultValue))) = clsYesNoVar.GetValue(_typConnection, YesNoType.YES))
 			Dim decCreditorTotalGross As Decimal = 0	'used to store the total of invoice lines, gross amount, for the credit.
 			Dim decCreditorTotalGST As Decimal = 0		'used to store the total of invoice lines, GST amount, for the credit.
 
@@ -49,7 +49,7 @@ Partial Public Class clsImport
 			' which skips rows with errors.
 			ProgressReset(_lValidRows)
 
-			lBasCategoryID = Val(clsDefValCredInvoice.GetValue(sFieldName:="GST_CATEGORY"))
+			lBasCategoryID = Val(clsDefValCredInvoice.GetValue("GST_CATEGORY", EnumReturnValue.DefaultValue))
 
 			' If any of the three ledger accounts cannot be resolved, the function returns False
 			' before anything is built or saved.
@@ -74,7 +74,7 @@ Partial Public Class clsImport
 				.CreditorID = _lExtraID1
 				.DueDate = clsDocumentAgeing.GetDueDate(.CreditorID, .InvoiceDate, _typConnection, 0, 0)
 				.Reference = _sExtraText2
-				.DocReferenceTypeID = clsCredInvoiceTypeVar.GetValue(e_Creditor_Invoice_Type.CREDITOR_INVOICE, , _typConnection)
+				.DocReferenceTypeID = clsCredInvoiceTypeVar.GetValue(e_Creditor_Invoice_Type.CREDITOR_INVOICE, ReturnTypes.ID, _typConnection)
 				.GrossAmount = decCreditorTotalGross
 				.TaxAmount = decCreditorTotalGST
 				.Discount = 0

@@ -482,6 +482,18 @@ Partial Public Class clsImport
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
+    ''' <summary>
+    ''' The import template the file is read with (0 = none chosen).
+    ''' </summary>
+    Public Property TemplateID() As Long
+        Get
+            Return _lImportTemplateID
+        End Get
+        Set(ByVal value As Long)
+            _lImportTemplateID = value
+        End Set
+    End Property
+
     Public Property ExtraID1() As Long
         Get
             Return _lExtraID1

@@ -71,7 +71,7 @@ Partial Public Class clsImport
                 End If
             Next
             If sMsg <> "" Then
-                DebugWriteline(sMsg)
+                clsCommonFunctions.DebugWriteline(sMsg)
             End If
 
         Catch ex As Exception
@@ -122,7 +122,7 @@ Partial Public Class clsImport
             Dim lstMismatchMappings As New List(Of TemplateMap)
 
             Dim bShowScanMessageingFound As Boolean = False
-            If IsModuleInst(LANTAVIA.Enums.enumLANTAVIAModules.PRODUCT_SCANNING, _typConnection) Then
+            If clsModulesInstalled.IsModuleInst(LANTAVIA.Enums.enumLANTAVIAModules.PRODUCT_SCANNING, _typConnection) Then
                 'Not every column should be found, if only a scan column is missing
                 Dim oShowScanTypes As New clsDefaultValueVar(_typConnection, "PRODUCT")
                 If oShowScanTypes.GetValue_DefaultValue("SHOW_SCAN_TYPES") = clsYesNoVar.Yes(_typConnection) Then
@@ -262,7 +262,7 @@ Partial Public Class clsImport
                                         Exit Function
                                     End If
                                     'Now create the new values
-                                    Dim dtNow As Date = GetServerDate(_typConnection)
+                                    Dim dtNow As Date = clsCommonFunctions.GetServerDate(_typConnection)
                                     Dim iCount As Integer = 0
                                     Dim bUsing As Boolean = False
                                     Dim sParamName As String = ""
@@ -306,9 +306,9 @@ Partial Public Class clsImport
                                                 ' nothing.
                                                 Case enumImportTemplateColumnType.FromPUDAreaCode, enumImportTemplateColumnType.ToPUDAreaCode
                                                     'Can create a pick up and delivery area
-                                                    If GetPickupDeliveryArea("WHERE Code = " & _typConnection.dbcConnector.Str2SQL(vVal), _typConnection).ID = 0 Then
+                                                    If clsPickupDeliveryArea.GetPickupDeliveryArea("WHERE Code = " & _typConnection.dbcConnector.Str2SQL(vVal), _typConnection).ID = 0 Then
                                                         'Code does not exist
-                                                        bAddedNewValue = InsertPickupDeliveryArea(New cls_PickupDeliveryArea With {.Code = vVal, .LastUpdated = dtNow}, _typConnection)
+                                                        bAddedNewValue = clsPickupDeliveryArea.InsertPickupDeliveryArea(New cls_PickupDeliveryArea With {.Code = vVal, .LastUpdated = dtNow}, _typConnection)
                                                         If bAddedNewValue Then
                                                             iCount += 1
                                                         Else
@@ -316,9 +316,9 @@ Partial Public Class clsImport
                                                         End If
                                                     End If
                                                 Case enumImportTemplateColumnType.ChargeZoneCode
-                                                    If GetChargeZone("WHERE Code = " & _typConnection.dbcConnector.Str2SQL(vVal), _typConnection).ID = 0 Then
+                                                    If clsChargeZone.GetChargeZone("WHERE Code = " & _typConnection.dbcConnector.Str2SQL(vVal), _typConnection).ID = 0 Then
                                                         'Code does not exist
-                                                        bAddedNewValue = InsertChargeZone(New cls_ChargeZone With {.Code = vVal, .LastUpdated = dtNow}, _typConnection)
+                                                        bAddedNewValue = clsChargeZone.InsertChargeZone(New cls_ChargeZone With {.Code = vVal, .LastUpdated = dtNow}, _typConnection)
                                                         If bAddedNewValue Then
                                                             iCount += 1
                                                         Else

@@ -315,7 +315,7 @@ exit_here:
                     typQueueColumn.Type = .WorkingFieldType
 
                     If .WorkingFieldType = enumDataType.Undefined Then
-                        DebugWriteline(String.Format("Working Data TYPE not defined for {0} using String", typQueueColumn.ColumnName))
+                        clsCommonFunctions.DebugWriteline(String.Format("Working Data TYPE not defined for {0} using String", typQueueColumn.ColumnName))
                         typQueueColumn.Type = enumDataType.StringEn
                     End If
 
@@ -400,7 +400,7 @@ exit_here:
 
                 Dim x As TemplateMap = xa
                 Dim l As List(Of IncomingField) = (From z As IncomingField In _lstInFields
-                                                   Where z.MapMatrix._XLSColumnHeader = x.XLSColumnHeader).ToList
+                                                   Where z.MapMatrix.XLSColumnHeader = x.XLSColumnHeader).ToList
 
 
                 ' Template columns missing from the incoming file still get their working
@@ -408,9 +408,9 @@ exit_here:
                 If l Is Nothing OrElse l.Count = 0 Then
                     'Need the thing below to deal with required/necessary columns in the template that are NOT in the incoming file
                     If x.AlwaysRequired Then
-                        DebugWriteline("Found Required column in Template that is not in the Incoming file '" & x.InColumnName & "'")
+                        clsCommonFunctions.DebugWriteline("Found Required column in Template that is not in the Incoming file '" & x.InColumnName & "'")
                     Else
-                        DebugWriteline("Found Optional column in Template that is not in the Incoming file '" & x.InColumnName & "'")
+                        clsCommonFunctions.DebugWriteline("Found Optional column in Template that is not in the Incoming file '" & x.InColumnName & "'")
                     End If
 
                     GenerateAddWorkingColumns(x, lstWorkingColsToAdd)
@@ -475,7 +475,7 @@ exit_here:
                 oFieldToSet = GetValueFromColumnType(drRow, eFromColumn)
                 bRtn = True
             Else
-                DebugWriteline("Unmanaged field data type.  Please add. This should be an exception but would be a disaster in the Imports...")
+                clsCommonFunctions.DebugWriteline("Unmanaged field data type.  Please add. This should be an exception but would be a disaster in the Imports...")
 
             End If
 

@@ -176,7 +176,7 @@ Partial Public Class clsImport
             ' TemplateID 12 and column type 5 give " Numfield1 = 12 AND Numfield2 = 5".
             Dim sInnerSql As String = " Numfield1 = " & Me.TemplateID.ToString
             sInnerSql &= " AND Numfield2 = " & iColType.ToString
-            lCurrentValue = Val(GetValue(_typConnection, sParam, ReturnTypes.NumField1, iColType.ToString, ReturnTypes.ID, False).ToString)
+            lCurrentValue = Val(clsParamVar.GetValue(_typConnection, sParam, ReturnTypes.NumField1, iColType.ToString, ReturnTypes.ID, False).ToString)
             ht("INNERSQL") = sInnerSql
             Dim lNewID As Long
             _typConnection.prmParameters.BrowseParameter(sParam, lNewID, sIncomingValue, ht)
@@ -227,7 +227,7 @@ GP_EXIT:
 
             ' Read from the newly chosen row before any update. TextField15 holds the
             ' IMPORT_TEMPLATE_ORDER text used below to find the matching order row.
-            Dim sOrderParam As String = GetValue(_typConnection, "IMPORT_TEMPLATE_FIELDS", ReturnTypes.ID, lNewID, ReturnTypes.Description)
+            Dim sOrderParam As String = clsParamVar.GetValue(_typConnection, "IMPORT_TEMPLATE_FIELDS", ReturnTypes.ID, lNewID, ReturnTypes.Description)
 
             If lNewID > 0 And Not (lNewID = lCurrentValue) Then
                 Dim sSQL As String = ""
@@ -274,7 +274,7 @@ GP_EXIT:
                 ' takes the field name too, so field and order rows stay named alike.
                 Dim sFilter As String = "TextField1 = " & _typConnection.dbcConnector.Str2RowFilter(sOrderParam)
                 sFilter &= " AND Numfield1 = " & Me.TemplateID
-                Dim lOrderParamID As Long = Val(GetValue(_typConnection, "IMPORT_TEMPLATE_ORDER", sFilter, ReturnTypes.ID))
+                Dim lOrderParamID As Long = Val(clsParamVar.GetValue(_typConnection, "IMPORT_TEMPLATE_ORDER", sFilter, ReturnTypes.ID))
                 If lOrderParamID > 0 Then
                     sSQL = " UPDATE [Param] " & vbNewLine
                     sSQL &= " SET [IsModified] = 1 " & vbNewLine
@@ -492,23 +492,23 @@ GP_EXIT:
                 ' A non-parameter reference takes precedence over RefParamID when both are set.
                 bLinksToReferenceTable = lRefNonParamID > 0
                 If bLinksToReferenceTable Then
-                    Dim sRefNonParamName As String = GetParamName(_typConnection, lRefNonParamID)
-                    DebugWriteline(sRefNonParamName)
+                    Dim sRefNonParamName As String = clsParamVar.GetParamName(_typConnection, lRefNonParamID)
+                    clsCommonFunctions.DebugWriteline(sRefNonParamName)
                     ' The menu name used to open the reference table is the Description of that
                     ' reference row.
-                    sRefTableMenuName = GetValue(_typConnection, sRefNonParamName, ReturnTypes.ID, lRefNonParamID.ToString, ReturnTypes.Description)
-                    DebugWriteline(sRefTableMenuName)
+                    sRefTableMenuName = clsParamVar.GetValue(_typConnection, sRefNonParamName, ReturnTypes.ID, lRefNonParamID.ToString, ReturnTypes.Description)
+                    clsCommonFunctions.DebugWriteline(sRefTableMenuName)
                     If sRefTableMenuName <> "" Then
                         bSuccess = True
                     End If
                 Else
-                    sParamNameContainingEndValue = GetParamDescName(_typConnection, lRefParamID)
+                    sParamNameContainingEndValue = clsParamVar.GetParamDescName(_typConnection, lRefParamID)
                     If sParamNameContainingEndValue <> "" Then
                         bSuccess = True
                     End If
                 End If
             Else
-                Call DebugWriteline("sParamName empty")
+                Call clsCommonFunctions.DebugWriteline("sParamName empty")
             End If
         Catch ex As Exception
             _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)

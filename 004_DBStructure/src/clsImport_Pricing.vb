@@ -42,11 +42,11 @@ Partial Public Class clsImport
             'CHECK
             For Each typPP As clsPriceParcel In lstReadyForDB
                 If typPP.typQBList Is Nothing OrElse typPP.typQBList.Count = 0 Then
-                    DebugWriteline("zero qty breaks")
+                    clsCommonFunctions.DebugWriteline("zero qty breaks")
                 End If
                 If typPP.typQBList Is Nothing OrElse typPP.typQBList.Count > 1 Then
-                    DebugWriteline("check qty breaks")
-                    DebugWriteline(typPP.typEffDate.Notes)
+                    clsCommonFunctions.DebugWriteline("check qty breaks")
+                    clsCommonFunctions.DebugWriteline(typPP.typEffDate.Notes)
                 End If
             Next
 
@@ -68,7 +68,7 @@ Partial Public Class clsImport
 
             ' Parcels that differ only in quantity bands or notes count as the same record. Any
             ' other header or date difference starts a new record.
-            If Not typLastPP Is Nothing AndAlso Not EqualClassValues(_typConnection, typLastPP, typThisPP, lstDifferences, {"comparer",
+            If Not typLastPP Is Nothing AndAlso Not clsCommonFunctions.EqualClassValues(_typConnection, typLastPP, typThisPP, lstDifferences, {"comparer",
                                                                           "typQBList",
                                                                           "QuantityBreak",
                                                                           "Notes"}) Then
@@ -171,8 +171,8 @@ Partial Public Class clsImport
             typPP.typPricingHeader.PricingCodeID = typPCVar.prmPricingCode.ID
             typPP.typPricingHeader._PricingCodeEnum = typPCVar.eInternalPricingEnum
 
-            If typPCVar.eInternalPricingEnum = clsPricingCode.enumInternalPricingCode.SsfLocalMileage Then
-                DebugWriteline("Trace")
+            If typPCVar.eInternalPricingEnum = enumInternalPricingCode.SsfLocalMileage Then
+                clsCommonFunctions.DebugWriteline("Trace")
             End If
 
 
@@ -224,7 +224,7 @@ Partial Public Class clsImport
                 End If
 
                 If Not typPP.typQBList Is Nothing Then
-                    DebugWriteline("adding more")
+                    clsCommonFunctions.DebugWriteline("adding more")
                 Else
                     typPP.typQBList = New List(Of cls_PricingQuantityBreak)
                 End If
@@ -370,7 +370,7 @@ Partial Public Class clsImport
                 ' The code must match exactly one map row. No match and a duplicate match both
                 ' return Nothing.
                 If _dtvMAPPricingCode.Count <> 1 Then
-                    DebugWriteline("Problem finding Pricing Code Mapping for " & strCode)
+                    clsCommonFunctions.DebugWriteline("Problem finding Pricing Code Mapping for " & strCode)
                     ' The shared view's filter is cleared on both paths, so the next row starts
                     ' from an unfiltered view.
                     _dtvMAPPricingCode.RowFilter = "" 'R13.8 amendment

@@ -281,6 +281,36 @@ Partial Public Class clsLANTAVIAForms
         Return bResult
     End Function
 
+    ''' <summary>
+    ''' The report item printed by its own (HTML template) print class, with the caller's legacy
+    ''' arguments: the document ID first, then a PrinterSettings to print straight away, or an
+    ''' output folder and file name for a PDF. Report items that have no such class print
+    ''' nothing and report it.
+    ''' </summary>
+    Private Function PrintXMLFormats(ByVal oArguments() As Object) As Boolean
+        Dim bResult As Boolean = False
+        Try
+            Dim lDocumentID As Long = CLng(oArguments(0))
+            Select Case ReportItem
+                Case enumLANTAVIAFormsReportItem.rptTMSConsignmentQuote
+                    bResult = clsCNQuotePrinting.Print(lDocumentID, _typConnection)
+                Case enumLANTAVIAFormsReportItem.Consignment
+                    If oArguments.Length >= 3 Then
+                        bResult = clsConsignmentPrintWeb.PrintConsignmentToPDF(lDocumentID, CStr(oArguments(1)), CStr(oArguments(2)), _typConnection)
+                    ElseIf oArguments.Length = 2 AndAlso TypeOf oArguments(1) Is PrinterSettings Then
+                        bResult = clsConsignmentPrintWeb.PrintConsignmentToPrinter(lDocumentID, DirectCast(oArguments(1), PrinterSettings), _typConnection)
+                    Else
+                        bResult = clsConsignmentPrintWeb.PrintConsignment(lDocumentID, _typConnection)
+                    End If
+                Case Else
+                    _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, "No form is set up for " & ReportItem.ToString & ".", MsgBoxStyle.Exclamation)
+            End Select
+        Catch ex As Exception
+            _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return bResult
+    End Function
+
     Public Function Print(ParamArray anyArgs() As Object) As Boolean
         Dim bResult As Boolean = False
 

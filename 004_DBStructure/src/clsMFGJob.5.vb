@@ -134,7 +134,7 @@ Partial Public Class clsMFGJob
             ' issued on an earlier print keep theirs.
             strUpdateSQL = strUpdateSQL & " WHERE PrintVersion = 0 AND JobID = " & lJobID & vbNewLine
             ' Both updates go to CompleteTransaction in one call.
-            CompleteTransaction(_typConnection, strUpdateSQL)
+            clsCommonFunctions.CompleteTransaction(_typConnection, strUpdateSQL)
         Catch ex As Exception
             _chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
@@ -334,7 +334,7 @@ Partial Public Class clsMFGJob
                     ' sub-assembly taken whole. A sub-assembly not taken whole is left out, so
                     ' only its own lines count.
                     Dim bIncludePart As Boolean = .TopLevel = 0 And Not ._ParentDebitAssemblyOnly And (.OtherBOMID = 0 Or .DebitAssemblyOnly = YesNoType.yntYes)
-                    DebugWriteline("3256:" & ._ProductCode & " " & .Quantity)
+                    clsCommonFunctions.DebugWriteline("3256:" & ._ProductCode & " " & .Quantity)
                     If bIncludePart Then
                         ' RowFilter serves as a lookup, so each product gets one row and
                         ' repeats are summed into it. That row keeps the code, BOMProcessID

@@ -196,7 +196,7 @@ Partial Public Class clsMFGJob
 
                     bReturn = PopulatePartsUsed(decThisComplete, typMfgJob, dtsVarAlloc, typConnection)
 
-                    DebugWriteline("clsMFGJob(3802) Processes:" & typMfgJob.Processes.Count & " dtsVarAlloc:" & dtsVarAlloc.Tables(0).Rows.Count)
+                    clsCommonFunctions.DebugWriteline("clsMFGJob(3802) Processes:" & typMfgJob.Processes.Count & " dtsVarAlloc:" & dtsVarAlloc.Tables(0).Rows.Count)
 
                     If bReturn = False Then
                         strReturn = "Problem completing Job (Parts Used) " & typMfgJob.JobNumber
@@ -418,7 +418,7 @@ Partial Public Class clsMFGJob
                             decMaxToReduceByParent = decAmountToReduce
                         End If
 
-                        DebugWriteline("clsMFGJob(5029) productID to be reduced " & lProductID)
+                        clsCommonFunctions.DebugWriteline("clsMFGJob(5029) productID to be reduced " & lProductID)
                         ' Quantity and SOHQuantity are overwritten, not adjusted, and each UPDATE
                         ' runs on its own without a transaction.
                         strSQL = "UPDATE MFG_JobProcess SET Quantity = " & decAmountToReduce _
@@ -653,27 +653,27 @@ Partial Public Class clsMFGJob
             Dim clsMFGOperation As New clsMFGJobOperation(_typConnection)
 
             clsMFGOperation.PopulateOperationalLines(typMFGJob)
-            DebugWriteline("clsMFGJob(3120) OperationLines " & typMFGJob.OperationLines.Count)
+            clsCommonFunctions.DebugWriteline("clsMFGJob(3120) OperationLines " & typMFGJob.OperationLines.Count)
 
             clsJobVariance.PopulateVarianceLines(typMFGJob)
-            DebugWriteline("clsMFGJob(3123) VarianceLines " & typMFGJob.VarianceLines.Count)
+            clsCommonFunctions.DebugWriteline("clsMFGJob(3123) VarianceLines " & typMFGJob.VarianceLines.Count)
 
             Dim clsExtMovement As New clsMFGJobExtMovement(_typConnection)
 
             clsExtMovement.PopulateExtMovementLines(typMFGJob)
-            DebugWriteline("clsMFGJob(3126) ExtMovementLines " & typMFGJob.ExternalMovementLines.Count)
+            clsCommonFunctions.DebugWriteline("clsMFGJob(3126) ExtMovementLines " & typMFGJob.ExternalMovementLines.Count)
 
 
             'Populate the CompletionLines
 
             clsCompleteLine.PopulateCompleteLines(typMFGJob)
-            DebugWriteline("clsMFGJob(3130) CompletionLines " & typMFGJob.CompletionLines.Count)
+            clsCommonFunctions.DebugWriteline("clsMFGJob(3130) CompletionLines " & typMFGJob.CompletionLines.Count)
 
             ' Get the Job scrap lines
             Dim clsScrp As New clsMFGJobScrap(_typConnection)
 
             clsScrp.PopulateJobScrapLines(typMFGJob)
-            DebugWriteline("clsMFGJob(3133) ScrapLines " & typMFGJob.ScrapLines.Count)
+            clsCommonFunctions.DebugWriteline("clsMFGJob(3133) ScrapLines " & typMFGJob.ScrapLines.Count)
 
 
         Catch ex As Exception

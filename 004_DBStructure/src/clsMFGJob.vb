@@ -630,4 +630,178 @@ Partial Public Class clsMFGJob
     End Function
 
 
+#Region "Job record"
+
+    ''' <summary>The stored columns of [MFG_Job] after [ID], named as the cls_MFG_Job fields.</summary>
+    Private Shared ReadOnly _sJobColumns() As String = {"JobNumber", "ProductID", "BOMID", "RoutingID", "SpecialJobFlag", "Quantity", "OriginalQuantity", "DateEntered", "JobDate", "DateRequired", "ScheduledStartDate", "ScheduledFinishDate", "DateCompleted", "WarehouseID", "FGWarehouseID", "BudgetHours", "BudgetAmount", "ActualHours", "ActualHoursEntered", "LabourRate", "ActualAmount", "StatusID", "DebitMaterial", "CreditFinishedGoods", "LastUpdated", "LastUserID", "EnteredByID", "OutstandingQuantity", "CompletedQuantity", "RunNumber", "RunReference", "Drawing", "Notes", "PrintVersion", "SalesOrderLineID", "TotalLabourCost", "TotalOverheadCost", "TotalMaterialCost", "TotalExternalProcCost", "LastCompletionDate", "ActivePickJobID", "PickedQty", "WorkCentreID", "ParentJobID", "TopMostJobID", "ChassisID", "ExternalJobID", "RequestCompletion", "RequestCompletionDate", "RequestCompletionUserID", "UseParentWorkCentre", "RequireDateRecalc", "IsRunReleased", "ProductionSequence", "RunJobSequence"}
+
+    Public Sub New()
+    End Sub
+
+    Public Sub New(ByVal typConnection As IConnectionVars)
+        _typConnection = typConnection
+        _chlHandler = typConnection.chlHandler
+        _dbcConnector = typConnection.dbcConnector
+    End Sub
+
+    ''' <summary>
+    ''' A field's value as SQL text: dates through Date2SQL (NULL when unset), texts through
+    ''' Str2SQL, enums and numbers as invariant numbers.
+    ''' </summary>
+    Private Function JobValueSQL(ByVal oValue As Object) As String
+        If oValue Is Nothing Then Return "NULL"
+        If TypeOf oValue Is Date Then Return If(CDate(oValue) = Date.MinValue, "NULL", _dbcConnector.Date2SQL(CDate(oValue)))
+        If TypeOf oValue Is String Then Return _dbcConnector.Str2SQL(CStr(oValue))
+        If TypeOf oValue Is [Enum] Then Return CLng(oValue).ToString
+        Return Convert.ToString(oValue, Globalization.CultureInfo.InvariantCulture)
+    End Function
+
+    ''' <summary>
+    ''' The insert of a job header (read the new ID with dbcConnector.Identity).
+    ''' </summary>
+    Public Function GetSQL_Insert_MFG_Job(ByVal typMFG_Job As cls_MFG_Job) As String
+        Dim sValues As New List(Of String)
+        Try
+            For Each sColumn As String In _sJobColumns
+                sValues.Add(JobValueSQL(GetType(cls_MFG_Job).GetProperty(sColumn).GetValue(typMFG_Job)))
+            Next
+            Return " INSERT INTO [MFG_Job] ([" & String.Join("], [", _sJobColumns) & "]) VALUES (" & String.Join(", ", sValues) & ") "
+        Catch ex As Exception
+            _chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return "EXEC LogCriticalError 'GetSQL_Insert_MFG_Job'"
+    End Function
+
+    ''' <summary>
+    ''' Sets a job's status (a MFG_JOB_STATUS parameter ID), stamped with the user and time.
+    ''' </summary>
+    Public Function GetSQL_UpdateStatus(ByVal lJobID As Long, ByVal lStatusID As Long) As String
+        Return " UPDATE [MFG_Job] SET [StatusID] = " & lStatusID & ", [LastUpdated] = GETDATE(), [LastUserID] = " & _chlHandler.UserID & " WHERE [ID] = " & lJobID & " " & vbNewLine
+    End Function
+
+    ''' <summary>
+    ''' The next run number of a product: one more than the highest of its jobs, at least
+    ''' iRunNumber. No row when the product has no job yet.
+    ''' </summary>
+    Private Function GetSQL_LargestRunNo(ByVal lProductID As Long, ByVal iRunNumber As Integer) As String
+        Return " SELECT CASE WHEN MAX([RunNumber]) + 1 > " & iRunNumber & " THEN MAX([RunNumber]) + 1 ELSE " & iRunNumber & " END AS [RunNumber] FROM [MFG_Job] WHERE [ProductID] = " & lProductID & " HAVING COUNT(*) > 0 "
+    End Function
+
+    ''' <summary>
+    ''' A job with (unless bHeaderOnly) its parts list (Processes) and operation lines; an empty job
+    ''' when not found. bSetPrevious keeps the loaded status, warehouses, quantities and chassis in
+    ''' the _Previous fields, which the commitment rollback and the update compare with.
+    ''' </summary>
+    Public Function GetMFG_Job(ByVal lJobID As Long, Optional ByVal bHeaderOnly As Boolean = False, Optional ByVal bSetPrevious As Boolean = True) As cls_MFG_Job
+        Dim typJob As New cls_MFG_Job
+        Try
+            Dim dtsDataset As DataSet = _dbcConnector.GetDataSet(" SELECT * FROM [MFG_Job] WHERE [ID] = " & lJobID)
+            Select Case _dbcConnector.DatasetIsEmpty(dtsDataset)
+                Case TrueFalseErrorType.Error
+                    _chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, _dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                Case TrueFalseErrorType.False
+                    Dim dtrRow As DataRow = dtsDataset.Tables(0).Rows(0)
+                    typJob.ID = CLng(dtrRow("ID"))
+                    For Each sColumn As String In _sJobColumns
+                        If Not dtrRow.Table.Columns.Contains(sColumn) OrElse IsDBNull(dtrRow(sColumn)) Then Continue For
+                        Dim prpField As System.Reflection.PropertyInfo = GetType(cls_MFG_Job).GetProperty(sColumn)
+                        If prpField.PropertyType.IsEnum Then
+                            prpField.SetValue(typJob, [Enum].ToObject(prpField.PropertyType, CInt(dtrRow(sColumn))))
+                        Else
+                            prpField.SetValue(typJob, Convert.ChangeType(dtrRow(sColumn), prpField.PropertyType, Globalization.CultureInfo.InvariantCulture))
+                        End If
+                    Next
+                    If Not bHeaderOnly Then
+                        Dim dtsProcesses As DataSet = _dbcConnector.GetDataSet(" SELECT * FROM [MFG_JobProcess] WHERE [JobID] = " & typJob.ID & " ORDER BY [SortingPosition], [ID] ")
+                        Dim lstProcesses As New List(Of cls_MFG_BOMProcess)
+                        If _dbcConnector.DatasetIsEmpty(dtsProcesses) = TrueFalseErrorType.False Then
+                            For Each dtrProcess As DataRow In dtsProcesses.Tables(0).Rows
+                                lstProcesses.Add(clsBOMProcess.Populate_FromRow(dtrProcess))
+                            Next
+                        End If
+                        typJob.Processes = lstProcesses.ToArray
+                    End If
+                    If bSetPrevious Then
+                        typJob._PreviousStatusID = typJob.StatusID
+                        typJob._PreviousFGWarehouseID = typJob.FGWarehouseID
+                        typJob._PreviousWarehouseID = typJob.WarehouseID
+                        typJob._PreviousQuantity = typJob.Quantity
+                        typJob._PreviousOutstanding = typJob.OutstandingQuantity
+                        typJob._PreviousChassisID = typJob.ChassisID
+                    End If
+            End Select
+        Catch ex As Exception
+            _chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return typJob
+    End Function
+
+    ''' <summary>
+    ''' Takes a job's commitments off as last stored (_Previous fields) and puts them on again as it
+    ''' stands, in the caller's transaction.
+    ''' </summary>
+    Public Function ReApplyCommittments(ByVal typMFG_Job As cls_MFG_Job, ByVal bIsForecast As Boolean) As Boolean
+        Try
+            If Not _dbcConnector.ExecTransaction(GetSQL_RollbackCommitments(typMFG_Job, bIsForecast)) Then Return False
+            typMFG_Job._PreviousOutstanding = typMFG_Job.OutstandingQuantity
+            typMFG_Job._PreviousFGWarehouseID = typMFG_Job.FGWarehouseID
+            typMFG_Job._PreviousWarehouseID = typMFG_Job.WarehouseID
+            Return CommitStock(typMFG_Job, bIsForecast)
+        Catch ex As Exception
+            _chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return False
+    End Function
+
+#End Region
+
+#Region "Operating days"
+
+    ''' <summary>
+    ''' A working day: Monday to Friday and not an unavailable date of the warehouse (or of all
+    ''' warehouses).
+    ''' </summary>
+    Public Function fncIsOperatingDay(ByVal lWarehouseID As Long, ByVal lWorkCentreID As Long, ByVal dtDate As Date, ByVal lShiftID As Long) As Boolean
+        If dtDate.DayOfWeek = DayOfWeek.Saturday OrElse dtDate.DayOfWeek = DayOfWeek.Sunday Then Return False
+        Dim sdDates = clsUnavailableDates.Get_AllUnavailableDates(_typConnection, " WHERE [Active] = 1 AND [TypeID] = " & CInt(clsUnavailableDates.eUnavailableDateTypes.Unavailable) &
+                                                                 " AND DATEADD(dd, 0, DATEDIFF(dd, 0, [DateDayUnavail])) = " & _dbcConnector.Date2SQL(dtDate.Date))
+        Return Not clsUnavailableDates.IsDayUnavailable(dtDate, lWarehouseID, lWorkCentreID, Nothing, sdDates, _typConnection)
+    End Function
+
+    ''' <summary>
+    ''' dtStart moved by decDays working days (back when negative); a part day moves by that part
+    ''' of iHoursPerDay hours.
+    ''' </summary>
+    Public Function fncAddOperatingDays(ByVal lWarehouseID As Long, ByVal lWorkCentreID As Long, ByVal dtStart As Date, ByVal decDays As Decimal, ByVal iHoursPerDay As Integer) As Date
+        Dim dtResult As Date = dtStart
+        Dim iStep As Integer = If(decDays < 0, -1, 1)
+        Dim iWholeDays As Integer = CInt(Math.Truncate(Math.Abs(decDays)))
+        Try
+            Do While iWholeDays > 0
+                dtResult = dtResult.AddDays(iStep)
+                If fncIsOperatingDay(lWarehouseID, lWorkCentreID, dtResult, 0) Then iWholeDays -= 1
+            Loop
+            dtResult = dtResult.AddHours(CDbl(decDays - Math.Truncate(decDays)) * iHoursPerDay)
+        Catch ex As Exception
+            _chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return dtResult
+    End Function
+
+    ''' <summary>
+    ''' The working days after dtFrom up to and including dtTo (negative when dtTo is earlier).
+    ''' </summary>
+    Public Function fncCountOperatingDays(ByVal lWarehouseID As Long, ByVal lWorkCentreID As Long, ByVal dtFrom As Date, ByVal dtTo As Date, ByVal lShiftID As Long) As Integer
+        Dim iCount As Integer = 0
+        Dim iStep As Integer = If(dtTo.Date < dtFrom.Date, -1, 1)
+        Dim dtDay As Date = dtFrom.Date
+        Do While dtDay <> dtTo.Date
+            dtDay = dtDay.AddDays(iStep)
+            If fncIsOperatingDay(lWarehouseID, lWorkCentreID, dtDay, lShiftID) Then iCount += iStep
+        Loop
+        Return iCount
+    End Function
+
+#End Region
+
 End Class

@@ -21,7 +21,7 @@ Public Class clsMFGJobOperation
         _dbcConnector = typConnection.dbcConnector
         _prmParam = DirectCast(typConnection.prmParameters, clsManageParameters)
         _mlpProcessor = DirectCast(typConnection.mlpProcessor, Multilingual.Processor)
-        DebugWriteline(" ok " & System.Reflection.MethodBase.GetCurrentMethod().Name)
+        clsCommonFunctions.DebugWriteline(" ok " & System.Reflection.MethodBase.GetCurrentMethod().Name)
 
     End Sub
 
@@ -322,10 +322,10 @@ Public Class clsMFGJobOperation
             sSQL = sSQL & ", [MFG_JobOperation].[OriginalProductID] "
             sSQL = sSQL & ", [MFG_JobOperation].[WastagePercentApplied] "
 
-            sSQL = sSQL & ", " & GetSQL_MLField(_chlHandler, "Code", "Status", "Status_ML", "OperationStatusCode")
-            sSQL = sSQL & ", " & GetSQL_MLField(_chlHandler, "Code", "MFG_WorkCentre", "MFG_WorkCentre_ML", "WorkCentreCode")
-            sSQL = sSQL & ", " & GetSQL_MLField(_chlHandler, "Description", "MFG_WorkCentre", "MFG_WorkCentre_ML", "WorkCentreDesc")
-            sSQL = sSQL & ", " & GetSQL_MLField(_chlHandler, "Code", "Product", "Product_ML", "ProductCode")
+            sSQL = sSQL & ", " & clsCommonFunctions.GetSQL_MLField(_chlHandler, "Code", "Status", "Status_ML", "OperationStatusCode")
+            sSQL = sSQL & ", " & clsCommonFunctions.GetSQL_MLField(_chlHandler, "Code", "MFG_WorkCentre", "MFG_WorkCentre_ML", "WorkCentreCode")
+            sSQL = sSQL & ", " & clsCommonFunctions.GetSQL_MLField(_chlHandler, "Description", "MFG_WorkCentre", "MFG_WorkCentre_ML", "WorkCentreDesc")
+            sSQL = sSQL & ", " & clsCommonFunctions.GetSQL_MLField(_chlHandler, "Code", "Product", "Product_ML", "ProductCode")
             ' ISNULL keeps these figures at 0 when the operation has no matching product, work
             ' centre or routing operation, instead of null.
             sSQL = sSQL & ", isnull(Product.Wastage, 0) as ProductWastagePercent "

@@ -337,11 +337,11 @@ Public Class clsMFGJobProductColour
 					.ChangeToProductDescription = typChangeToProduct.LongDescription
 					.bSubstituteNotFound = False
 
-					DebugWriteline("Substitute found " & .ChangeToProductCode & sSQL)
+					clsCommonFunctions.DebugWriteline("Substitute found " & .ChangeToProductCode & sSQL)
 				Else
 					' Exit Function returns bResult, which is still False.
 					.bSubstituteNotFound = True
-					DebugWriteline("Substitute NOT found " & .ProductCode & sSQL)
+					clsCommonFunctions.DebugWriteline("Substitute NOT found " & .ProductCode & sSQL)
 					Exit Function
 				End If
 

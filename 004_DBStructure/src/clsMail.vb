@@ -49,6 +49,13 @@ Public Class clsMail
     End Sub
 
     ''' <summary>
+    ''' Only the server is set; no stored settings are read.
+    ''' </summary>
+    Public Sub New(ByVal sSMTPServer As String)
+        MyBase.New(sSMTPServer)
+    End Sub
+
+    ''' <summary>
     ''' This subroutine is a constructor of clsMail class.
     ''' It assigns the passed SMTP Address to SMTPServer Member Variable of clsMail class. 
     ''' It invokes GetSMTPDetails subroutine to fetch additional information(SMTP credentials, emailfrom, etc..) from configuration. 

@@ -113,6 +113,263 @@ Partial Public Class clsNewPricingCodeVariables
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Sets the value the search uses for one table type of the code.
+    ''' </summary>
+    Public Sub SetPricingTableID(ByVal eTableType As enumPricingTableType, ByVal lTableID As Long)
+        Try
+            _dicAllTableValues(eTableType) = lTableID
+        Catch ex As Exception
+            _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Copies the values set for the code's tables into the search's PricingTableID_n fields (n being
+    ''' the table's line on the code): every table with None, else only the tables of eTableType.
+    ''' </summary>
+    Public Sub AssignToPricingSearch(ByRef typPricingSearch As cls_PricingSearch, Optional ByVal eTableType As enumPricingTableType = enumPricingTableType.None)
+        Try
+            For Each typTable As cls_PricingTable In CodeTablesList
+                If eTableType = enumPricingTableType.None OrElse typTable.TableTypeEnum = eTableType Then
+                    If _dicAllTableValues.ContainsKey(typTable.TableTypeEnum) Then typTable.TableID = _dicAllTableValues(typTable.TableTypeEnum)
+                    typPricingSearch.SetPricingTable(typTable.PricingTableLineNumber, typTable.TableID)
+                End If
+            Next
+        Catch ex As Exception
+            _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' As above, for a search of this code on dteSearchDate.
+    ''' </summary>
+    Public Sub AssignToPricingSearch(ByRef typPricingSearch As cls_PricingSearch, ByVal dteSearchDate As Date, Optional ByVal eTableType As enumPricingTableType = enumPricingTableType.None)
+        Try
+            typPricingSearch.SearchDate = dteSearchDate
+            typPricingSearch.PricingCodeID = prmPricingCode.ID
+            AssignToPricingSearch(typPricingSearch, eTableType)
+        Catch ex As Exception
+            _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Loads pricing code lPricingCodeID (a PRICING_CODE parameter): its internal pricing code
+    ''' (NumField10), its main pricing type (TextField3) and its tables. Slots 1 to 9 of the code
+    ''' name their PRICING_TABLE parameter in NumField1 to NumField9, slots 10 to 12 in NumField11 to
+    ''' NumField13; a table's PRICING_TABLE_TYPE_ENUM parameter (its NumField1) gives the table type.
+    ''' </summary>
+    Private Sub LoadPricingCode(ByVal lPricingCodeID As Long)
+        Try
+            prmPricingCode = _typConnection.prmParameters.GetParamClass("PRICING_CODE", lPricingCodeID)
+            _eInternalPricingEnum = CType(clsParamVar.GetEnum(_typConnection, "INTERNAL_PRICING_CODE", CLng(prmPricingCode.NumField10), ReturnTypes.NumField1, False), enumInternalPricingCode)
+            _eMainPricingType = CType(CInt(Val(prmPricingCode.TextField3)), enumPricingType)
+            CodeTablesList.Clear()
+            With prmPricingCode
+                Dim aTableIDs() As Double = { .NumField1, .NumField2, .NumField3, .NumField4, .NumField5, .NumField6, .NumField7, .NumField8, .NumField9, .NumField11, .NumField12, .NumField13}
+                For iLine As Integer = 1 To 12
+                    Dim lTableParamID As Long = CLng(aTableIDs(iLine - 1))
+                    If lTableParamID > 0 Then
+                        Dim typTable As New cls_PricingTable
+                        typTable.PricingTableLineNumber = iLine
+                        typTable.TableTypeID = lTableParamID
+                        typTable.TableParamClass = _typConnection.prmParameters.GetParamClass("PRICING_TABLE", lTableParamID)
+                        typTable.TableEnumParamClass = _typConnection.prmParameters.GetParamClass("PRICING_TABLE_TYPE_ENUM", CLng(typTable.TableParamClass.NumField1))
+                        typTable.TableTypeEnum = CType(CInt(typTable.TableEnumParamClass.NumField1), enumPricingTableType)
+                        CodeTablesList.Add(typTable)
+                    End If
+                Next
+            End With
+        Catch ex As Exception
+            _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The row of FullMatchingEffDates that the last search of this code took its values from.
+    ''' </summary>
+    Private _drMatchedRow As DataRow = Nothing
+
+    ''' <summary>
+    ''' Searches this code's effective dates for typPricingSearch (its table values, date and
+    ''' quantity) under the code's table search settings. Of the matching rows the most specific
+    ''' (most tables with a value), then the latest, is taken; with quantity breaks only the band
+    ''' holding the search quantity. Its values go into the search, which becomes LastPricingSearch.
+    ''' When nothing is found and bAllowReciprocal, the reciprocal search (the from/to pairs
+    ''' swapped) is tried. True when found.
+    ''' </summary>
+    Public Function SearchPricingValues(ByRef typPricingSearch As cls_PricingSearch, Optional ByVal bAllowReciprocal As Boolean = True, Optional ByVal bIsReciprocalSearch As Boolean = False,
+                                        Optional ByVal bIncludeCalcMethod As Boolean = False) As TrueFalseErrorType
+        Dim eResult As TrueFalseErrorType = TrueFalseErrorType.False
+        Try
+            _drMatchedRow = Nothing
+            typPricingSearch.PricingCodeID = prmPricingCode.ID
+            Dim sSQL As String = GetSQL_PricingCode(typPricingSearch, eGridContents.General_Price Or eGridContents.TableCodes Or eGridContents.HiddenFields Or eGridContents.NoSort)
+            If sSQL = "" Then Return TrueFalseErrorType.Error
+            _dtsMatchingEffDates = _typConnection.dbcConnector.GetDataSet(sSQL)
+            Select Case _typConnection.dbcConnector.DatasetIsEmpty(_dtsMatchingEffDates)
+                Case TrueFalseErrorType.Error
+                    _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, _typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                    Return TrueFalseErrorType.Error
+                Case TrueFalseErrorType.False
+                    Dim iBestScore As Integer = -1
+                    Dim dteBest As Date = Date.MinValue
+                    For Each drRow As DataRow In _dtsMatchingEffDates.Tables(0).Rows
+                        If IsQuantityBreak AndAlso drRow.Table.Columns.Contains("QtyFrom") Then
+                            If IsDBNull(drRow("QtyFrom")) Then Continue For
+                            If Not (Val(drRow("QtyFrom").ToString) <= typPricingSearch.SearchQuantity AndAlso typPricingSearch.SearchQuantity < Val(drRow("QtyTo").ToString)) Then Continue For
+                        End If
+                        Dim iScore As Integer = 0
+                        For iLine As Integer = 1 To 12
+                            If drRow.Table.Columns.Contains("PricingTableID_" & iLine) AndAlso Val(drRow("PricingTableID_" & iLine).ToString) <> 0 Then iScore += 1
+                        Next
+                        Dim dteEffective As Date = If(IsDBNull(drRow("EffectiveDate")), Date.MinValue, CDate(drRow("EffectiveDate")))
+                        If iScore > iBestScore OrElse (iScore = iBestScore AndAlso dteEffective > dteBest) Then
+                            _drMatchedRow = drRow
+                            iBestScore = iScore
+                            dteBest = dteEffective
+                        End If
+                    Next
+                    If _drMatchedRow IsNot Nothing Then
+                        With typPricingSearch
+                            .PricingEffectiveID = CLng(Val(_drMatchedRow("PricingEffectiveDateID").ToString))
+                            If _drMatchedRow.Table.Columns.Contains("FixedValue") Then .FixedValue = Val(_drMatchedRow("FixedValue").ToString)
+                            .VariableValue = If(_drMatchedRow.Table.Columns.Contains("ValuePerUnit"), Val(_drMatchedRow("ValuePerUnit").ToString), .FixedValue)
+                            If _drMatchedRow.Table.Columns.Contains("MinimumValue") Then .MinimumValue = Val(_drMatchedRow("MinimumValue").ToString)
+                            If _drMatchedRow.Table.Columns.Contains("MaximumQty") Then .MaximumQty = Val(_drMatchedRow("MaximumQty").ToString)
+                            .MaximumQtyTypeEnum = CType(CInt(Val(_drMatchedRow("MaximumQtyTypeEnum").ToString)), enumMaximumValueType)
+                            If _drMatchedRow.Table.Columns.Contains("QtyFrom") Then
+                                .QtyFrom = Val(_drMatchedRow("QtyFrom").ToString)
+                                .QtyTo = Val(_drMatchedRow("QtyTo").ToString)
+                            End If
+                        End With
+                        eResult = TrueFalseErrorType.True
+                    End If
+            End Select
+            LastPricingSearch = typPricingSearch
+            If eResult <> TrueFalseErrorType.True AndAlso bAllowReciprocal AndAlso Not _bInRecursiveSearch AndAlso Not bIsReciprocalSearch Then
+                Dim eReciprocal As TrueFalseErrorType = ReciprocalSearch(typPricingSearch, bIncludeCalcMethod)
+                If eReciprocal = TrueFalseErrorType.True Then eResult = eReciprocal
+            End If
+        Catch ex As Exception
+            _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            eResult = TrueFalseErrorType.Error
+        End Try
+        Return eResult
+    End Function
+
+    ''' <summary>
+    ''' The value of table eTableType in the header the last search matched (its own value in
+    ''' typPricingSearch when the search matched nothing). True when the code holds the table and
+    ''' the value is not 0.
+    ''' </summary>
+    Public Function GetMatchedTableID(ByVal eTableType As enumPricingTableType, ByVal typPricingSearch As cls_PricingSearch, ByRef lMatchedID As Long) As Boolean
+        lMatchedID = 0
+        Try
+            Dim typTable As cls_PricingTable = CodeTablesList.FirstOrDefault(Function(x) x.TableTypeEnum = eTableType)
+            If typTable Is Nothing Then Return False
+            Dim sColumn As String = "PricingTableID_" & typTable.PricingTableLineNumber
+            If _drMatchedRow IsNot Nothing AndAlso _drMatchedRow.Table.Columns.Contains(sColumn) Then
+                lMatchedID = CLng(Val(_drMatchedRow(sColumn).ToString))
+            ElseIf typPricingSearch IsNot Nothing Then
+                lMatchedID = CLng(CallByName(typPricingSearch, sColumn, CallType.Get))
+            End If
+        Catch ex As Exception
+            _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return lMatchedID <> 0
+    End Function
+
+    ''' <summary>
+    ''' The enumeration value (NumField1 of its parameter row) of the value the last search matched
+    ''' for table eTableType, a parameter table such as the calculation method; 0 when none.
+    ''' </summary>
+    Public Function GetFeedBackEnum(ByVal eTableType As enumPricingTableType) As Integer
+        Try
+            Dim lMatchedID As Long
+            If Not GetMatchedTableID(eTableType, LastPricingSearch, lMatchedID) Then Return 0
+            Dim typTable As cls_PricingTable = CodeTablesList.First(Function(x) x.TableTypeEnum = eTableType)
+            Dim sParam As String = typTable.TableParamClass.TextField2
+            If sParam = "" Then Return 0
+            Return CInt(_typConnection.prmParameters.GetParamClass(sParam, lMatchedID).NumField1)
+        Catch ex As Exception
+            _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return 0
+    End Function
+
+    ''' <summary>
+    ''' The code and description of this pricing code, for messages.
+    ''' </summary>
+    Public Function DescribePricingCode() As String
+        Return (prmPricingCode.Code & " - " & prmPricingCode.Description).Trim(" "c, "-"c)
+    End Function
+
+    ''' <summary>
+    ''' The value set for table eTableType into lTableID; True when the code holds the table.
+    ''' </summary>
+    Public Function GetPricingTableID(ByVal eTableType As enumPricingTableType, ByRef lTableID As Long) As Boolean
+        lTableID = 0
+        Try
+            If Not Contains(eTableType) Then Return False
+            If _dicAllTableValues.ContainsKey(eTableType) Then lTableID = _dicAllTableValues(eTableType)
+            Return True
+        Catch ex As Exception
+            _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' The pricing codes of the extra charges this code gives for the search: the headers of this
+    ''' code that match the search (its table search settings; the ExtraCharge table must hold a
+    ''' charge; the product-specific table, when the code has one, one of lstProductIDs, or 0 too
+    ''' with bIncludeNonSpecific) name extra charges, and each active charge links to its pricing
+    ''' code (ExtraCharge.PricingCodePID). eReciprocalType, the three flags and lMainCriteriaID
+    ''' are the callers' options of the search; this search does not apply them.
+    ''' </summary>
+    Private Function GetExtraChargePricingHeaders(ByRef typPricingSearch As cls_PricingSearch, ByVal lstProductIDs As List(Of Long), ByVal eReciprocalType As eReciprocalTypes,
+                                                  ByVal bOption1 As Boolean, ByVal bOption2 As Boolean, ByVal bOption3 As Boolean, ByVal bIncludeNonSpecific As Boolean,
+                                                  ByVal lMainCriteriaID As Long) As List(Of Long)
+        Dim lstReturn As New List(Of Long)
+        Dim aSavedSettings() As EnumSearchSettings = TableSearchSettings.ToArray
+        Dim dicSavedValues As New Dictionary(Of Integer, List(Of Long))(typPricingSearch.MultiplePricingValues)
+        Try
+            Dim typChargeTable As cls_PricingTable = CodeTablesList.FirstOrDefault(Function(x) x.TableTypeEnum = enumPricingTableType.ExtraCharge)
+            If typChargeTable Is Nothing Then Return lstReturn
+            TableSearchSettings(typChargeTable.PricingTableLineNumber - 1) = EnumSearchSettings.MustExist
+            Dim typProductTable As cls_PricingTable = CodeTablesList.FirstOrDefault(Function(x) x.TableTypeEnum = enumPricingTableType.PricingTable_ProductSpecific)
+            If typProductTable IsNot Nothing AndAlso lstProductIDs IsNot Nothing AndAlso lstProductIDs.Count > 0 Then
+                Dim lstValues As New List(Of Long)(lstProductIDs)
+                If bIncludeNonSpecific Then lstValues.Add(0)
+                typPricingSearch.MultiplePricingValues(typProductTable.PricingTableLineNumber) = lstValues
+                TableSearchSettings(typProductTable.PricingTableLineNumber - 1) = EnumSearchSettings.SearchMultipleValuesAlways
+            End If
+            typPricingSearch.PricingCodeID = prmPricingCode.ID
+            Dim dtsHeaders As DataSet = _typConnection.dbcConnector.GetDataSet(GetSQL_PricingCode(typPricingSearch, eGridContents.TableCodes Or eGridContents.HiddenFields Or eGridContents.NoSort))
+            If _typConnection.dbcConnector.DatasetIsEmpty(dtsHeaders) <> TrueFalseErrorType.False Then Return lstReturn
+            Dim lstChargeIDs As New List(Of Long)
+            For Each drRow As DataRow In dtsHeaders.Tables(0).Rows
+                Dim lChargeID As Long = CLng(Val(drRow("PricingTableID_" & typChargeTable.PricingTableLineNumber).ToString))
+                If lChargeID > 0 AndAlso Not lstChargeIDs.Contains(lChargeID) Then lstChargeIDs.Add(lChargeID)
+            Next
+            If lstChargeIDs.Count = 0 Then Return lstReturn
+            Dim dtsCodes As DataSet = _typConnection.dbcConnector.GetDataSet("SELECT DISTINCT [PricingCodePID] FROM [ExtraCharge] WHERE [Active] = 1 AND [PricingCodePID] > 0 AND [ID] IN (" & String.Join(", ", lstChargeIDs) & ")")
+            If _typConnection.dbcConnector.DatasetIsEmpty(dtsCodes) = TrueFalseErrorType.False Then
+                For Each drRow As DataRow In dtsCodes.Tables(0).Rows
+                    lstReturn.Add(CLng(drRow("PricingCodePID")))
+                Next
+            End If
+        Catch ex As Exception
+            _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        Finally
+            aSavedSettings.CopyTo(TableSearchSettings, 0)
+            typPricingSearch.MultiplePricingValues = dicSavedValues
+        End Try
+        Return lstReturn
+    End Function
+
     Private Function AssignParentTableValue(ByVal eForParent As enumPricingTableType, ByVal lValue As Long) As Boolean
         Dim blnRetVal As Boolean = False
         Try

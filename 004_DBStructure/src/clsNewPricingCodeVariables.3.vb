@@ -161,7 +161,7 @@ Partial Public Class clsNewPricingCodeVariables
             ' this code itself and its internal type is TubsCvrs_RM. Its negation is passed to
             ' the header search below.
             If typConsignment._ChargeTypePricingCodeID = prmPricingCode.ID Then
-                If eInternalPricingEnum = enumInternalPricingType.TubsCvrs_RM Then
+                If eInternalPricingEnum = enumInternalPricingCode.TubsCvrs_RM Then
                     bIsTruckingMetCode = True
                 End If
             End If

@@ -336,11 +336,11 @@ Partial Public Class clsNewPricingCodeVariables
                     typParam.TextField5 = drwRow("TextField5").ToString
                     ' CInt and CDbl throw on DBNull. A null flag or numeric column therefore
                     ' aborts the copy, and the caller receives a partly filled cls_Param.
-                    typParam.FlagField1 = CInt(drwRow("FlagField1"))
-                    typParam.FlagField2 = CInt(drwRow("FlagField2"))
-                    typParam.FlagField3 = CInt(drwRow("FlagField3"))
-                    typParam.FlagField4 = CInt(drwRow("FlagField4"))
-                    typParam.FlagField5 = CInt(drwRow("FlagField5"))
+                    typParam.FlagField1 = CType(CInt(drwRow("FlagField1")), YesNoType)
+                    typParam.FlagField2 = CType(CInt(drwRow("FlagField2")), YesNoType)
+                    typParam.FlagField3 = CType(CInt(drwRow("FlagField3")), YesNoType)
+                    typParam.FlagField4 = CType(CInt(drwRow("FlagField4")), YesNoType)
+                    typParam.FlagField5 = CType(CInt(drwRow("FlagField5")), YesNoType)
                     typParam.NumField1 = CDbl(drwRow("NumField1"))
                     typParam.NumField2 = CDbl(drwRow("NumField2"))
                     typParam.NumField3 = CDbl(drwRow("NumField3"))

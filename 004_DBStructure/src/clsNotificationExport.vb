@@ -277,7 +277,7 @@ Public Class clsNotificationExport
 
             ' A file that can't be deleted, e.g. because it is locked, returns False without
             ' logging.
-            If IO.File.Exists(sFileName) Then 'Try deleting the file first
+            If File.Exists(sFileName) Then 'Try deleting the file first
                 Try
                     File.Delete(sFileName)
                 Catch ex As Exception
@@ -757,7 +757,7 @@ Public Class clsNotificationExport
                 End Try
             End If
 
-            If IO.File.Exists(sFileName) Then 'Try deleting the file first
+            If File.Exists(sFileName) Then 'Try deleting the file first
                 Try
                     File.Delete(sFileName)
                 Catch ex As Exception
@@ -1339,7 +1339,7 @@ WriteFileComplete:
                 End Try
             End If
 
-            If IO.File.Exists(sFileName) Then 'Try deleting the file first
+            If File.Exists(sFileName) Then 'Try deleting the file first
                 Try
                     File.Delete(sFileName)
                 Catch ex As Exception
@@ -2802,7 +2802,7 @@ WriteFileComplete:
 
             ' The folder is not created here, so a missing FileLocation makes File.Create throw,
             ' and the catch logs it.
-            If IO.File.Exists(sFileName) Then 'Try deleting the file first
+            If File.Exists(sFileName) Then 'Try deleting the file first
                 Try
                     File.Delete(sFileName)
                 Catch ex As Exception

@@ -10,6 +10,17 @@ Imports System.Collections.Concurrent
 ''' </summary>
 Public Class clsParamVar
     ''' <summary>
+    ''' Parameter lists the transport classes open by these names (the same lists clsParamName
+    ''' holds; CAT_MANIFEST is the MANIFEST client-preference group).
+    ''' </summary>
+    Public Const CAT_TRCK_STAT As String = clsParamName.TrackingStatus
+    Public Const CAT_TRCK_LOC As String = clsParamName.TrackingLocation
+    Public Const CAT_OFFSITE_TYPE As String = clsParamName.OffsiteType
+    Public Const CAT_FREIGHT_TYPE As String = clsParamName.FreightType
+    Public Const CAT_TRNS_PKG_STATUS As String = clsParamName.TransportPackageStatus
+    Public Const CAT_MANIFEST As String = "MANIFEST"
+
+    ''' <summary>
     ''' Last database name seen by GetCachedParameters. It is used as the key prefix when a
     ''' connection arrives without a connector.
     ''' </summary>

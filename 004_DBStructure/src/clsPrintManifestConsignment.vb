@@ -60,7 +60,7 @@ Public Class clsPrintManifestConsignment
         Try
             Dim lCnsList As New List(Of Long)
             Dim sSql As String = ""
-            Dim lLocTypeID As Long = clsParamVar.GetID(typConnection, "TRACKING_LOCATION", ParamVarLevels.Trk_Tracking_Location, ReturnTypes.NumField1)
+            Dim lLocTypeID As Long = clsParamVar.GetID(typConnection, "TRACKING_LOCATION", e_TrackingLocation.Manifest, ReturnTypes.NumField1)
 
             sSql = sSql & " SELECT "
             sSql = sSql & "     TRK.ConsignmentID AS ID "

@@ -197,8 +197,8 @@ Public Class clsPrintPurchaseOrderReceipt
             End If
 
             With _typPurchaseOrder
-                typSupplier.GetDetails(.SupplierID, sSupCode, sSupName, , , , typConnection.chlHandler)
-                typEnteredBy.GetDetails(.EnteredByID, , sEnteredByName, , , , typConnection.chlHandler)
+                typSupplier.GetDetails(.SupplierID, sSupCode, sSupName, "", "", AdvancedTextBox.eSearchField.ID, typConnection.chlHandler)
+                typEnteredBy.GetDetails(.EnteredByID, "", sEnteredByName, "", "", AdvancedTextBox.eSearchField.ID, typConnection.chlHandler)
                 stbHeader.Replace("%CompanyName%", HttpUtility.HtmlEncode(_typCompanyInfo.Name))
                 stbHeader.Replace("%OrderNo%", .OrderNo & "-" & .BackOrderNo)
                 stbHeader.Replace("%OrderDate%", HttpUtility.HtmlEncode(typConnection.mlpProcessor.FormatDate(.OrderDate, "DATE_Short")))

@@ -78,7 +78,7 @@ Public Class clsPrintingOption
                 ' testing mode.
                 .TestOnlyEmail = ""
                 If clsTestingMode.TestingMode Then
-                    .TestOnlyEmail = clsParamVar.GetValue(typConnection, "SYS_PREFERENCES", 1, "TEST_EMAIL_RECEIVER", 2, blnDontAddINIData:=False, blnDontAddTESTValue:=False).Trim
+                    .TestOnlyEmail = clsParamVar.GetValue(typConnection, "SYS_PREFERENCES", ReturnTypes.Code, "TEST_EMAIL_RECEIVER", ReturnTypes.TextField1, False, False).Trim
                 End If
             End With
             Return True

@@ -1461,7 +1461,7 @@ Public Class clsProdScheduleCalendar
             Else
 
                 If _thrProcessDataThread IsNot Nothing AndAlso _thrProcessDataThread.IsAlive Then
-                    DebugWriteline("Busy thread")
+                    clsCommonFunctions.DebugWriteline("Busy thread")
 
                     Exit Try
                 End If

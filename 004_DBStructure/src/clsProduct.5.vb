@@ -207,6 +207,32 @@ Partial Public Class clsProduct
         End Try
         Return sSQL
     End Function
+    ''' <summary>
+    ''' The first product sCondition (its own WHERE, on GetSQL_Product's columns) selects; a blank
+    ''' product when none does. With bGetImage its image is read too; unless bProductOnly its
+    ''' alternate units of measure and allergens are loaded as well.
+    ''' </summary>
+    Public Shared Function GetProduct(ByVal typConnection As IConnectionVars, ByVal sCondition As String, Optional ByVal bGetImage As Boolean = False, Optional ByVal bProductOnly As Boolean = True) As cls_Product
+        Dim typProduct As New cls_Product
+        Try
+            Dim lstProducts As List(Of cls_Product) = Populate_ProductList(typConnection, typConnection.dbcConnector.GetDataSet(GetSQL_Product(typConnection, sCondition, bGetImage)), 0, bGetImage)
+            If lstProducts.Count = 0 Then Return typProduct
+            typProduct = lstProducts(0)
+            If Not bProductOnly Then
+                typProduct.AlternateUnitOfMeasures = clsProdAltUOM.GetProductUnitsOfMeasure(typConnection, " WHERE [ProductID] = " & typProduct.ID).ToArray
+                typProduct.Allergens = clsProductAllergen.GetProductAllergenList(" WHERE [ProductID] = " & typProduct.ID, typConnection)
+            End If
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return typProduct
+    End Function
+
+    ''' <summary>The product with this ID (see the overload above).</summary>
+    Public Shared Function GetProduct(ByVal typConnection As IConnectionVars, ByVal lProductID As Long, Optional ByVal bGetImage As Boolean = False, Optional ByVal bProductOnly As Boolean = True) As cls_Product
+        Return GetProduct(typConnection, " WHERE [ID] = " & lProductID, bGetImage, bProductOnly)
+    End Function
+
     Public Shared Function GetSummarisedDetails(ByVal lProductID As Int64, ByVal typConnection As IConnectionVars) As DataSet
         Dim dst As DataSet = Nothing
         Try

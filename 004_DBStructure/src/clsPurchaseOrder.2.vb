@@ -109,11 +109,11 @@ Partial Public Class clsPurchaseOrder
 
             ' Replaces any lines already on the object with those just read. Count is at least 1
             ' here, because the empty case returned above.
-            ReDim typPurchaseOrder.PurchaseOrderLines(typPOLines.Count - 1)
+            typPurchaseOrder.PurchaseOrderLines = New List(Of cls_PurchaseOrderLine)
 
             For lCount = 0 To typPOLines.Count - 1
 
-                typPurchaseOrder.PurchaseOrderLines(lCount) = clsPurchaseOrderLine.Populate_PurchaseOrderLine(typPOLines, typConnection, lCount)
+                typPurchaseOrder.PurchaseOrderLines.Add(clsPurchaseOrderLine.Populate_PurchaseOrderLine(typPOLines, typConnection, lCount))
 
                 With typPurchaseOrder.PurchaseOrderLines(lCount)
 

@@ -195,7 +195,7 @@ Public Class clsPurchaseOrderAnswer
             If Not bSuccess Then Return False
 
 
-            For iLine As Integer = 0 To typPurchaseOrder.PurchaseOrderLines.Length - 1
+            For iLine As Integer = 0 To typPurchaseOrder.PurchaseOrderLines.Count - 1
                 With typPurchaseOrder.PurchaseOrderLines(iLine)
                     For iBatchLine As Integer = 0 To .BatchDetailLines.Count - 1
                         For iAnswerLine As Integer = 0 To .BatchDetailLines(iBatchLine).PurchaseOrderAnswers.Count - 1

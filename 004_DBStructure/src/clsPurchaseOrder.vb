@@ -473,4 +473,120 @@ Partial Public Class clsPurchaseOrder
 
 #End Region
 
+#Region "Get / Update"
+
+    ''' <summary>
+    ''' The first order sSearchClause (its own WHERE) selects; a blank order (ID 0) when none does.
+    ''' </summary>
+    Public Shared Function GetPurchaseOrder(ByVal sSearchClause As String, ByVal typConnection As IConnectionVars) As cls_PurchaseOrder
+        Dim typPurchaseOrder As New cls_PurchaseOrder
+        Try
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_PurchaseOrder(typConnection, sSearchClause))
+            Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
+                Case TrueFalseErrorType._Error
+                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                Case TrueFalseErrorType._False
+                    clsCustomerOrderLine.FillFromRow(typPurchaseOrder, dtsDataset.Tables(0).Rows(0))
+            End Select
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return typPurchaseOrder
+    End Function
+
+    ''' <summary>The order with this ID; unless bHeaderOnly with its lines (without batch lines).</summary>
+    Public Shared Function GetPurchaseOrder(ByVal lPurchaseOrderID As Long, ByVal typConnection As IConnectionVars, Optional ByVal bHeaderOnly As Boolean = False) As cls_PurchaseOrder
+        Dim typPurchaseOrder As cls_PurchaseOrder = GetPurchaseOrder(" WHERE [ID] = " & lPurchaseOrderID, typConnection)
+        If Not bHeaderOnly AndAlso typPurchaseOrder.ID > 0 Then clsPurchaseOrderLine.PopulatePurchaseOrderLines(typPurchaseOrder, typConnection, True)
+        Return typPurchaseOrder
+    End Function
+
+    ''' <summary>
+    ''' The order with its lines and their batch lines; with bIncludeAnswers each batch line also
+    ''' holds its receipt answers (which SavePurchaseOrderAnswers writes back).
+    ''' </summary>
+    Public Shared Function GetPurchaseOrderDetails(ByVal lPurchaseOrderID As Long, ByVal typConnection As IConnectionVars, Optional ByVal bIncludeAnswers As Boolean = False) As cls_PurchaseOrder
+        Dim typPurchaseOrder As cls_PurchaseOrder = GetPurchaseOrder(" WHERE [ID] = " & lPurchaseOrderID, typConnection)
+        Try
+            If typPurchaseOrder.ID = 0 Then Return typPurchaseOrder
+            clsPurchaseOrderLine.PopulatePurchaseOrderLines(typPurchaseOrder, typConnection, False)
+            If bIncludeAnswers Then
+                Dim dtvAnswers As New DataView(typConnection.dbcConnector.GetDataSet(clsPurchaseOrderAnswer.GetSQL_PurchaseOrderAnswer(typConnection, " WHERE [PurchaseOrderID] = " & lPurchaseOrderID)).Tables(0))
+                For Each typLine As cls_PurchaseOrderLine In typPurchaseOrder.PurchaseOrderLines
+                    For Each typBatch As cls_PurchaseOrderBatchDetail In typLine.BatchDetailLines
+                        dtvAnswers.RowFilter = "PurchaseOrderBatchDetailID = " & typBatch.ID
+                        For iRow As Integer = 0 To dtvAnswers.Count - 1
+                            typBatch.PurchaseOrderAnswers.Add(clsPurchaseOrderAnswer.Populate_PurchaseOrderAnswer(dtvAnswers, typConnection, iRow))
+                        Next
+                    Next
+                Next
+            End If
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return typPurchaseOrder
+    End Function
+
+    ''' <summary>
+    ''' Saves the order as one unit of work: the header, then (unless bFinancialOnly) its lines and
+    ''' batch lines and the batch lines' answers; for a receipt (_IsReceipt) the quantities received
+    ''' since the order was loaded go into stock (stock transactions, clsProductWarehouseBatchBin).
+    ''' It begins and commits its own transaction unless bWithinTxn. False on any failure.
+    ''' </summary>
+    Public Shared Function UpdatePurchaseOrder(ByVal typPurchaseOrder As cls_PurchaseOrder, ByVal bFinancialOnly As Boolean, ByVal typConnection As IConnectionVars,
+                                               Optional ByVal bWithinTxn As Boolean = False) As Boolean
+        Dim bSave As Boolean = False
+        Try
+            If Not bWithinTxn Then typConnection.dbcConnector.BeginTransaction()
+            bSave = typConnection.dbcConnector.ExecTransaction(GetSQL_Update_PurchaseOrder(typPurchaseOrder, typConnection))
+            If bSave AndAlso Not bFinancialOnly Then bSave = clsPurchaseOrderLine.SavePurchaseOrderLines(typPurchaseOrder, typConnection)
+            If bSave AndAlso Not bFinancialOnly Then bSave = clsPurchaseOrderAnswer.SavePurchaseOrderAnswers(typPurchaseOrder, typConnection)
+
+            If bSave AndAlso typPurchaseOrder._IsReceipt Then
+                Dim lstTransactions As New List(Of cls_WMS_StockTransaction)
+                For Each typLine As cls_PurchaseOrderLine In typPurchaseOrder.PurchaseOrderLines
+                    For Each typBatch As cls_PurchaseOrderBatchDetail In typLine.BatchDetailLines
+                        Dim dQtyReceived As Double = typBatch.QtyReceived - typBatch._OrigQtyReceived
+                        If dQtyReceived = 0 Then Continue For
+                        lstTransactions.Add(New cls_WMS_StockTransaction With {
+                            .PrincipalID = typPurchaseOrder.PrincipalID, .ProductID = typLine.ProductID, .WarehouseID = typPurchaseOrder.WarehouseID,
+                            .BinLocationID = typBatch.BinLocationID, .Serial_Batch = typBatch.SerialBatch, .GradeID = typBatch.GradeID,
+                            .UseByDate = typBatch.UseByDate, .MfgDate = typBatch.MfgDate,
+                            .Qty = CDec(dQtyReceived * If(typLine._UOMConvQty = 0, 1D, typLine._UOMConvQty)), .TransactionQty = dQtyReceived,
+                            .TransactionDate = Now, .DocumentDate = typPurchaseOrder.ReceiptDate, .TransactionType = StockTransType.PO,
+                            .ReferenceID = typPurchaseOrder.ID, .UserID = typConnection.chlHandler.UserID, .UOMID = typLine.ProductUOMID})
+                    Next
+                Next
+                If lstTransactions.Count > 0 Then
+                    bSave = clsStockTransaction.InsertStockTransactions(lstTransactions, typConnection)
+                    If bSave Then bSave = clsProductWarehouseBatchBin.UpdateStockLevels(lstTransactions, typConnection, False, False, False)
+                End If
+            End If
+
+            If Not bWithinTxn Then
+                If bSave Then bSave = typConnection.dbcConnector.CommitTransaction()
+                If Not bSave Then
+                    typConnection.dbcConnector.RollbackTransaction()
+                    If typConnection.dbcConnector.GetErrorException IsNot Nothing Then
+                        typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                    End If
+                End If
+            End If
+            If bSave Then
+                For Each typLine As cls_PurchaseOrderLine In typPurchaseOrder.PurchaseOrderLines
+                    For Each typBatch As cls_PurchaseOrderBatchDetail In typLine.BatchDetailLines
+                        typBatch._OrigQtyReceived = typBatch.QtyReceived
+                    Next
+                Next
+            End If
+        Catch ex As Exception
+            If Not bWithinTxn Then typConnection.dbcConnector.RollbackTransaction()
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+            bSave = False
+        End Try
+        Return bSave
+    End Function
+
+#End Region
+
 End Class

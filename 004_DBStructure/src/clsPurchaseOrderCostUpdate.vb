@@ -470,9 +470,9 @@ Public Class clsPurchaseOrderCostUpdate
                 ' Financial status 5 marks the stock rows under the credit note document type; any
                 ' other status uses the invoice type.
                 If typPurchaseOrder.FinancialStatusID = clsParamVar.GetID(typConnection, "PURCHASE_ORDER_FIN_STATUS", 5, ReturnTypes.NumField1, False) Then
-                    sSQL &= " AND DocumentType = " & CStr(DocumentType.PurchaseCreditNote)
+                    sSQL &= " AND DocumentType = " & CStr(eStockDistributionType.PurchaseCreditNote)
                 Else
-                    sSQL &= " AND DocumentType = " & CStr(DocumentType.PurchaseInvoice)
+                    sSQL &= " AND DocumentType = " & CStr(eStockDistributionType.PurchaseOrderInvoiced)
                 End If
                 bSuccessFlag = typConnection.dbcConnector.ExecTransaction(sSQL)
 

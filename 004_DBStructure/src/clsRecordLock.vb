@@ -11,6 +11,14 @@ Public Class clsRecordLock
 	''' or non-numeric setting gives 0, which turns timed release off and is never re-read.
 	''' </summary>
 	Private Shared _iDisconnectAutoReleaseTime As Integer = -1	'# Minutes before a record is automatically released if moved from the computer.
+
+	''' <summary>
+	''' Lock groups as the RECORD_LOCK_TYPE rows carry them (the eRecordLockType number of the
+	''' group's header record).
+	''' </summary>
+	Public Enum RecordLockTypeEnum
+		CustomerOrderHeader = eRecordLockType.CustomerOrder
+	End Enum
 #Region "Inbuilt Basic SQL Functions"
 	''' <summary>
 	''' Reads row lRow, default 0. An empty dataset or an error gives a new blank object; errors are

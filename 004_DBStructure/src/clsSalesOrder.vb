@@ -509,5 +509,200 @@ Partial Public Class clsSalesOrder
 
 #End Region
 
+#Region "Get / Update"
+
+    Public Shared Function GetSQL_SalesOrder(ByVal typConnection As IConnectionVars, Optional ByVal sCondition As String = "") As String
+        Return " SELECT [SalesOrder].* FROM [SalesOrder] " & sCondition
+    End Function
+
+    ''' <summary>
+    ''' The order of row lRow of the first table (a blank order when there is none); each column
+    ''' fills the member of the same name. _OrigOperationalStatusID keeps the status as loaded.
+    ''' </summary>
+    Public Shared Function Populate_SalesOrder(ByVal dtsDataset As DataSet, ByVal typConnection As IConnectionVars, Optional ByVal lRow As Long = 0) As cls_SalesOrder
+        Dim typSalesOrder As New cls_SalesOrder
+        Try
+            Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
+                Case TrueFalseErrorType._Error
+                    typConnection.chlHandler.Err_Handler(MethodInfo.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                Case TrueFalseErrorType._False
+                    If dtsDataset.Tables(0).Rows.Count > lRow Then
+                        clsCustomerOrderLine.FillFromRow(typSalesOrder, dtsDataset.Tables(0).Rows(CInt(lRow)))
+                        typSalesOrder._OrigOperationalStatusID = typSalesOrder.OperationalStatusID
+                    End If
+            End Select
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(MethodInfo.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return typSalesOrder
+    End Function
+
+    Public Shared Function GetSalesOrder(ByVal lSalesOrderID As Long, ByVal typConnection As IConnectionVars, Optional ByVal bHeaderOnly As Boolean = False) As cls_SalesOrder
+        Return GetSalesOrder(" WHERE [ID] = " & lSalesOrderID, typConnection, bHeaderOnly)
+    End Function
+
+    ''' <summary>
+    ''' The first order sSearchClause (with its own WHERE) selects; a blank order when none does.
+    ''' Unless bHeaderOnly, its destination address, customer and warehouse state are loaded too.
+    ''' </summary>
+    Public Shared Function GetSalesOrder(ByVal sSearchClause As String, ByVal typConnection As IConnectionVars, Optional ByVal bHeaderOnly As Boolean = False) As cls_SalesOrder
+        Dim typSalesOrder As New cls_SalesOrder
+        Try
+            typSalesOrder = Populate_SalesOrder(typConnection.dbcConnector.GetDataSet(GetSQL_SalesOrder(typConnection, sSearchClause)), typConnection, 0)
+            If Not bHeaderOnly AndAlso typSalesOrder.ID > 0 Then
+                clsAddress.GetAddress(typConnection, typSalesOrder.DestinationAddressID, typSalesOrder.DestinationAddress)
+                PopulateCustomer(typSalesOrder, typConnection)
+                PopulateWarehouse(typSalesOrder, typConnection)
+            End If
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(MethodInfo.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return typSalesOrder
+    End Function
+
+    ''' <summary>The order's customer (debtor) with its postal address.</summary>
+    Public Shared Sub PopulateCustomer(ByVal typSalesOrder As cls_SalesOrder, ByVal typConnection As IConnectionVars)
+        clsSalesOrder_Quote.PopulateCustomer(typSalesOrder, typConnection)
+    End Sub
+
+    ''' <summary>Whether the order's warehouse is single-bin and whether it is in stocktake.</summary>
+    Public Shared Sub PopulateWarehouse(ByVal typSalesOrder As cls_SalesOrder, ByVal typConnection As IConnectionVars)
+        clsSalesOrder_Quote.PopulateWarehouse(typSalesOrder, typConnection)
+    End Sub
+
+    ''' <summary>The order's LastUpdated (Date.MinValue when there is no such order).</summary>
+    Public Shared Function GetSalesOrderLastUpdated(ByVal lSalesOrderID As Long, ByVal typConnection As IConnectionVars) As Date
+        Try
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet("SELECT LastUpdated FROM SalesOrder WHERE ID = " & lSalesOrderID)
+            If typConnection.dbcConnector.DatasetIsEmpty(dtsDataset) = TrueFalseErrorType._False AndAlso Not IsDBNull(dtsDataset.Tables(0).Rows(0).Item("LastUpdated")) Then
+                Return CDate(dtsDataset.Tables(0).Rows(0).Item("LastUpdated"))
+            End If
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(MethodInfo.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return Date.MinValue
+    End Function
+
+    ''' <summary>
+    ''' Works out the order's totals from its lines and extra charges: SubTotal is the sum of the
+    ''' line extensions, TotalExtraCharges the charges net of their discount, Tax the sum of the
+    ''' line and charge taxes (each rounded to TAX_DECIMALS), TotalAmount their sum. Only the
+    ''' object in memory changes.
+    ''' </summary>
+    Public Shared Sub CalculateTotals(ByVal typSalesOrder As cls_SalesOrder, ByVal typConnection As IConnectionVars)
+        Try
+            If _typDefault Is Nothing Then _typDefault = New clsDefaultValueVar(typConnection, "SALES_ORDER")
+            Dim iTaxDecimals As Integer = Val(_typDefault.GetValue("TAX_DECIMALS", EnumReturnValue.Value))
+            If iTaxDecimals = 0 Then iTaxDecimals = 2
+            Dim decSubTotal As Decimal = 0
+            Dim decCharges As Decimal = 0
+            Dim decTax As Decimal = 0
+            If typSalesOrder.SalesOrderLines IsNot Nothing Then
+                For Each typLine As cls_SalesOrderLine In typSalesOrder.SalesOrderLines
+                    If typLine._IsDeleted Then Continue For
+                    decSubTotal += typLine.LineExtension
+                    decTax += System.Math.Round(CDec(typLine.Tax), iTaxDecimals)
+                Next
+            End If
+            If typSalesOrder.SalesOrderExtraCharges IsNot Nothing Then
+                For Each typCharge As cls_SalesOrderExtraCharge In typSalesOrder.SalesOrderExtraCharges
+                    decCharges += CDec(typCharge.ChargeTotal) - CDec(typCharge.DiscAmount)
+                    decTax += System.Math.Round(CDec(typCharge.Tax), iTaxDecimals)
+                Next
+            End If
+            typSalesOrder.SubTotal = decSubTotal
+            typSalesOrder.TotalExtraCharges = decCharges
+            typSalesOrder.Tax = decTax
+            typSalesOrder.TotalAmount = decSubTotal + decCharges + decTax
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(MethodInfo.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+    End Sub
+
+    ' The header columns an update writes (those GetSQL_Insert_SalesOrder writes, less the dates
+    ' the insert stamps).
+    Private Shared ReadOnly _sUpdateColumns As String() = {"OrderNo", "BackOrderNo", "OrderDate", "CustomerID", "EmployeeID", "CustomerReference", "Reference", "CustomerPickupFlag",
+        "DestinationID", "DestinationManAddress", "DestinationName", "DestinationAddressID", "DestinationContactName", "DestinationTelephoneNo", "DestinationAreaID", "DeliveryFlag",
+        "DeliveryDate", "DeliveryTimeFrom", "DeliveryTimeTo", "WarehouseID", "DispatchBinID", "OperationalStatusID", "FinancialStatusID", "Instructions", "OrderPrinted",
+        "DespatchDockedPrinted", "AllowPartialBackorders", "Operator", "SubTotal", "LocalSubTotal", "TotalExtraCharges", "LocalTotalExtraCharges", "Tax", "LocalTax", "TotalAmount",
+        "LocalTotalAmount", "ExciseDutyAmount", "IsExciseExempt", "Notes", "LastUserID", "ChargeZoneID", "DeliveryRunID", "ConsignmentReference", "EnteredByID", "SalesmanID",
+        "SalesAreaID", "TaxExemptFlag", "TaxExempt", "CarrierID", "IsDirectInvoice", "IsCreditNote", "QuoteID", "CreditStock", "CreditInvoiceID", "CreditReasonID", "DespatchDate",
+        "InvoiceDate", "TaxTypeID", "DeliveryRequired", "DespatchedByID", "NumField1", "NumField2", "TextField1", "TextField2", "TextField3", "FlagField1", "FlagField2",
+        "BulkPickSlipID", "SubcontractorID", "TransportModeID", "TotalCartons", "IsImported", "OrderTypeID", "MFGWarehouseID", "ProFormaInvoiceID", "ExportedDate", "OrderSourceID",
+        "IncotermID", "ReceiverPort", "WeighbridgeDocket", "CurrencyID", "ExchangeRate", "AllowReceiptByCarton", "StockReOrderID", "WebUserID", "ManCustAddressFlag",
+        "ManCustomerName", "ManCustomerAddress", "ManCustomerContact", "TemplateID", "BoxNumber", "SourceID", "ServiceID", "OrderLinesTypeID", "FreightCost",
+        "ExternalConsignmentNo", "ExternalID", "CarrierLabelFileName", "IsTransfer", "MaxNumberUsed"}
+
+    ''' <summary>
+    ''' The UPDATE of the order's header row (LastUpdated and OrderChangedDate take the time).
+    ''' </summary>
+    Public Shared Function GetSQL_Update_SalesOrder(ByVal typSalesOrder As cls_SalesOrder, ByVal typConnection As IConnectionVars) As String
+        Dim sSQL As String = ""
+        Try
+            Dim lstSet As New List(Of String) From {"[LastUpdated] = GETDATE()", "[OrderChangedDate] = GETDATE()"}
+            For Each sColumn As String In _sUpdateColumns
+                Dim objValue As Object = CallByName(typSalesOrder, sColumn, CallType.Get)
+                Dim sValue As String
+                If TypeOf objValue Is String OrElse objValue Is Nothing Then
+                    sValue = typConnection.dbcConnector.Str2SQL(If(CStr(objValue), ""))
+                ElseIf TypeOf objValue Is Date Then
+                    sValue = If(CDate(objValue) = Date.MinValue, "NULL", typConnection.dbcConnector.Date2SQL(CDate(objValue)))
+                Else
+                    sValue = Str(CDbl(objValue)).Trim
+                End If
+                lstSet.Add("[" & sColumn & "] = " & sValue)
+            Next
+            sSQL = " UPDATE [SalesOrder] SET " & String.Join(", ", lstSet) & " WHERE [ID] = " & typSalesOrder.ID
+        Catch ex As Exception
+            sSQL = "EXEC LogCriticalError '" & MethodInfo.GetCurrentMethod().Name & "'"
+            typConnection.chlHandler.Err_Handler(MethodInfo.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return sSQL
+    End Function
+
+    ''' <summary>
+    ''' Saves the order as one unit of work: its destination address (unless bFinancialOnly), the
+    ''' header, its lines and extra charges, then the back order of what was not shipped when
+    ''' _CreateBackOrder is set. It begins and commits its own transaction unless bWithinTxn, where
+    ''' the caller owns it. False on any failure. (The stock movements of a despatch, bDespatch, and
+    ''' the invoice of bInvoice are not done here.)
+    ''' </summary>
+    Public Shared Function UpdateSalesOrder(ByVal typSalesOrder As cls_SalesOrder, ByVal bDespatch As Boolean, ByVal bInvoice As Boolean, ByVal bFinancialOnly As Boolean,
+                                            ByVal bAllowNegative As Boolean, ByVal typConnection As IConnectionVars, Optional ByVal bWithinTxn As Boolean = False,
+                                            Optional ByVal bFromPurchaseOrder As Boolean = False, Optional ByVal typRePriceConsignment As IRepriceConsignment = Nothing,
+                                            Optional ByVal objProgress As Object = Nothing, Optional ByVal bSilent As Boolean = False) As Boolean
+        Dim bReturn As Boolean = True
+        Try
+            If Not bWithinTxn Then typConnection.dbcConnector.BeginTransaction()
+
+            If Not bFinancialOnly Then
+                typSalesOrder.DestinationAddressID = clsAddress.SaveAddress(typSalesOrder.DestinationAddress, typConnection)
+                bReturn = (typSalesOrder.DestinationAddressID > -1)
+            End If
+            typSalesOrder.LastUserID = typConnection.chlHandler.UserID
+            If bReturn Then bReturn = typConnection.dbcConnector.ExecTransaction(GetSQL_Update_SalesOrder(typSalesOrder, typConnection))
+            If bReturn Then bReturn = clsSalesOrderLine.SaveSalesOrderLines(typSalesOrder, typConnection)
+            If bReturn Then bReturn = clsSalesOrderExtraCharge.SaveSalesOrderExtraCharges(typSalesOrder, typConnection)
+            If bReturn AndAlso typSalesOrder._CreateBackOrder Then bReturn = (CreateBackOrder(typSalesOrder, typConnection) <> "")
+
+            If Not bWithinTxn Then
+                If bReturn Then bReturn = typConnection.dbcConnector.CommitTransaction()
+                If Not bReturn Then
+                    typConnection.dbcConnector.RollbackTransaction()
+                    If Not bSilent AndAlso typConnection.dbcConnector.GetErrorException IsNot Nothing Then
+                        typConnection.chlHandler.Err_Handler(MethodInfo.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                    End If
+                End If
+            End If
+            If bReturn Then typSalesOrder._OrigOperationalStatusID = typSalesOrder.OperationalStatusID
+        Catch ex As Exception
+            If Not bWithinTxn Then typConnection.dbcConnector.RollbackTransaction()
+            typConnection.chlHandler.Err_Handler(MethodInfo.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+            bReturn = False
+        End Try
+        Return bReturn
+    End Function
+
+#End Region
 
 End Class

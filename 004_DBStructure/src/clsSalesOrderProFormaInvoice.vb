@@ -511,7 +511,7 @@ Public Class clsSalesOrderProFormaInvoice
             stbTemp.Replace("%CarrierName%", Web.HttpUtility.HtmlEncode(sCarrierName))
 
             stbTemp.Replace("%ConsignRef%", Web.HttpUtility.HtmlEncode(_typSalesOrder.ConsignmentReference))
-            clsUser.GetDetails(_typSalesOrder.EnteredByID, , sEnteredBy, , , AdvancedTextBox.eSearchField.Code, typConnection.chlHandler)
+            clsUser.GetDetails(_typSalesOrder.EnteredByID, "", sEnteredBy, "", "", AdvancedTextBox.eSearchField.ID, typConnection.chlHandler)
             stbTemp.Replace("%EnteredByName%", Web.HttpUtility.HtmlEncode(sEnteredBy))
             stbTemp.Replace("%Warehouse%", Web.HttpUtility.HtmlEncode(_typWarehouse.Description))
             typEmail = clsEmail.GetDefaultEmail(LANTAVIA.Enums.ReferenceType.Debtor, _typSalesOrder.CustomerID, typConnection)

@@ -432,12 +432,12 @@ Public Class clsSendSMS
             If lConsignmentID <= 0 Then Exit Function
 
             Dim lCreatedStatusID As Long = clsParamVar.GetID(typConnection, "EMAILLOG_STATUS", EnumEmailLogDetailStatus.Created, ReturnTypes.TextField1, False)
-            Dim lCreatedDocTypeID As Long = clsParamVar.GetID(typConnection, "EXPORT_MAILING_TYPE", DocumentTemplateType.eFT_CTC, ReturnTypes.TextField1, False)
+            Dim lCreatedDocTypeID As Long = clsParamVar.GetID(typConnection, "EXPORT_MAILING_TYPE", EnumEmailAndExportType.eExport_CTC, ReturnTypes.TextField1, False)
 
             Dim objSMSTemplate As cls_SMSTemplate = clsSMSTemplate.GetSMSTemplate("WHERE TemplateForID = " & lCreatedDocTypeID, typConnection)
             If objSMSTemplate.ID = 0 Then Return False
 
-            Dim lDocumentTypeID As Long = clsParamVar.GetID(typConnection, "EXPORT_MAILING_TYPE", DocumentTemplateType.eFT_CTC, ReturnTypes.TextField1, False)
+            Dim lDocumentTypeID As Long = clsParamVar.GetID(typConnection, "EXPORT_MAILING_TYPE", EnumEmailAndExportType.eExport_CTC, ReturnTypes.TextField1, False)
 
             If lDocumentTypeID <= 0 Then Exit Function
             Dim objSMSLog As cls_SMSLog = clsSMSLog.GetSMSLog($" WHERE DocumentID = {lConsignmentID.ToString()} AND DocumentTypeID = {lDocumentTypeID.ToString()} AND DocumentID_2 = {lSenderOrReceiver.ToString()} AND StatusID IN ({lCreatedStatusID.ToString()})", typConnection)
@@ -462,14 +462,14 @@ Public Class clsSendSMS
             If Not clsModulesInstalled.IsModuleInst(enumLANTAVIAModules.eFreightTrack, typConnection, False) Then Exit Function
             If lConsignmentID <= 0 Then Exit Function
 
-            Dim lDocumentTypeID As Long = clsParamVar.GetID(typConnection, "EXPORT_MAILING_TYPE", DocumentTemplateType.eFT_CTC, ReturnTypes.TextField1, False)
+            Dim lDocumentTypeID As Long = clsParamVar.GetID(typConnection, "EXPORT_MAILING_TYPE", EnumEmailAndExportType.eExport_CTC, ReturnTypes.TextField1, False)
             Dim objSMSTemplate As cls_SMSTemplate = clsSMSTemplate.GetSMSTemplate("WHERE TemplateForID = " & lDocumentTypeID, typConnection)
             If objSMSTemplate.ID = 0 Then Return False
             If objSMSTemplate.Active = YesNoType.No Then Return False
 
             ' This holds the same document type ID as lDocumentTypeID and is used as the type in
             ' the lookup below, not as a document ID.
-            Dim lDocumentID As Long = clsParamVar.GetID(typConnection, "EXPORT_MAILING_TYPE", DocumentTemplateType.eFT_CTC, ReturnTypes.TextField1, False)
+            Dim lDocumentID As Long = clsParamVar.GetID(typConnection, "EXPORT_MAILING_TYPE", EnumEmailAndExportType.eExport_CTC, ReturnTypes.TextField1, False)
 
             Dim lstRecipients As New List(Of String)
             If GetSMSRecipients(-1, lDocumentID, lConsignmentID, objSMSTemplate.ReceiverTelephoneTypeID, lSenderOrReceiver, lstRecipients, typConnection) AndAlso lstRecipients.Count > 0 Then
@@ -493,12 +493,12 @@ Public Class clsSendSMS
             If Not clsModulesInstalled.IsModuleInst(enumLANTAVIAModules.eFreightTrack, typConnection, False) Then Exit Function
             If lConsignmentID <= 0 Then Exit Function
 
-            Dim lDocumentTypeID As Long = clsParamVar.GetID(typConnection, "EXPORT_MAILING_TYPE", DocumentTemplateType.eFT_NextJob, ReturnTypes.TextField1, False)
+            Dim lDocumentTypeID As Long = clsParamVar.GetID(typConnection, "EXPORT_MAILING_TYPE", EnumEmailAndExportType.eExport_NextJob, ReturnTypes.TextField1, False)
             Dim objSMSTemplate As cls_SMSTemplate = clsSMSTemplate.GetSMSTemplate("WHERE TemplateForID = " & lDocumentTypeID, typConnection)
             If objSMSTemplate.ID = 0 Then Return False
             If objSMSTemplate.Active = YesNoType.No Then Return False
 
-            Dim lDocumentID As Long = clsParamVar.GetID(typConnection, "EXPORT_MAILING_TYPE", DocumentTemplateType.eFT_NextJob, ReturnTypes.TextField1, False)
+            Dim lDocumentID As Long = clsParamVar.GetID(typConnection, "EXPORT_MAILING_TYPE", EnumEmailAndExportType.eExport_NextJob, ReturnTypes.TextField1, False)
 
             Dim lstRecipients As New List(Of String)
             ' No check is made for an existing log, so each successful call creates another

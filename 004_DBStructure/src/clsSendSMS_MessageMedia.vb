@@ -335,7 +335,7 @@ Public Class clsSendSMS_MessageMedia
             'Set the email setup id 
             iEmailingSetupID = CLng(Val(typConnection.prmParameters.GetParamID("EMAILING_TYPE",
                                                                    SearchParam_Types.ByTypeOther_CompanyCarrierFarmVesselAgentID_Text,
-                                                                   CStr(EnumEmailSetupType.SMS),
+                                                                   CStr(eEmailingType.SMS),
                                                                    SearchParam_SortByTypes.ByTypeOther)))
 
             Dim cSMS_emailSetup As LANTAVIA.Entities.cls_Param = typConnection.prmParameters.GetParamClass("EMAIL_SETUP",

@@ -155,12 +155,12 @@ Public Class clsSenderReceiver_ML
 			sSQL = GetSQL_SenderReceiver_ML(" WHERE " & "[SenderReceiverID] = " & lSenderReceiverID & " AND [LanguageID] = " & iLanguageID, typConnection)
 			Dim dsContacts As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
 			Select Case typConnection.dbcConnector.DatasetIsEmpty(dsContacts)
-				Case clsDBConnector.eCheckValues.Invalid
+				Case DBConnector.clsDBConnector.eCheckValues.Invalid
 					typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
 					Return False
-				Case clsDBConnector.eCheckValues.Valid
+				Case DBConnector.clsDBConnector.eCheckValues.Valid
 					Return True
-				Case clsDBConnector.eCheckValues.NotValid
+				Case DBConnector.clsDBConnector.eCheckValues.NotValid
 					Return False
 				' Any other value falls through to the final Return False.
 				Case Else

@@ -18,11 +18,11 @@ Partial Public Class clsServerQueue
 
             ' Created consignments are only queued here for later re-pricing; nothing is priced in
             ' this call.
-            If typServerQueue.ActionEnum = Actions.Create Then                'create
+            If typServerQueue.ActionEnum = eServerQueueAction.Create Then                'create
                 'activity is already acquired
                 lstRePriceList.Add(typServerQueue)
 
-            ElseIf typServerQueue.ActionEnum = Actions.Update Then           'update
+            ElseIf typServerQueue.ActionEnum = eServerQueueAction.Update Then           'update
 
                 'activity is already acquired
                 Return ProcessUpdateConsignmentActuals(typServerQueue, typConnection, lstRePriceList)

@@ -42,14 +42,14 @@ Partial Public Class clsServerQueue
                 Return False 'Unable to process
             End If
             ' An empty header is rejected here only for PickDespatch.
-            If typConnection.dbcConnector.DatasetIsEmpty(dtsPick) = TrueFalseErrorType.True And typServerQueue.ActionEnum = enumAction.PickDespatch Then
+            If typConnection.dbcConnector.DatasetIsEmpty(dtsPick) = TrueFalseErrorType.True And typServerQueue.ActionEnum = eServerQueueAction.PickDespatch Then
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, New Exception("Unable to find header pick information for Order ID " & lngOrderID), MsgBoxStyle.Critical)
                 Return False 'Unable to process
             End If
             drwPick = dtsPick.Tables(0).Rows(0)
 
             'Check the status of a pick
-            If typServerQueue.ActionEnum = enumAction.PickDespatch Then
+            If typServerQueue.ActionEnum = eServerQueueAction.PickDespatch Then
                 ' Only PickDespatch checks the current status. The listed statuses stop the pick,
                 ' and any other status carries on.
                 Select Case clsParamVar.GetEnum(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", CLng(drwPick("OperationalStatusID")), ReturnTypes.NumField1)
@@ -130,7 +130,7 @@ Partial Public Class clsServerQueue
             strSQL.AppendLine("EXEC dbo.RollbackCustOrder " & lngOrderID)
             strSQL.AppendLine(" DELETE FROM CustomerOrderBatchDetail WHERE CustomerOrderID = " & lngOrderID & " AND (QtyShipped <> 0 OR QtyPicked <> 0)")
             strSQL.AppendLine("DELETE FROM CustomerOrderPackage WHERE CustomerOrderID = " & lngOrderID)
-            If typServerQueue.ActionEnum = enumAction.PickDespatch Then
+            If typServerQueue.ActionEnum = eServerQueueAction.PickDespatch Then
                 ' Shipped quantities are reset only for PickDespatch.
                 strSQL.AppendLine("UPDATE CustomerOrderLine SET QtyShipped = 0 WHERE CustomerOrderID = " & lngOrderID)
             End If
@@ -142,7 +142,7 @@ Partial Public Class clsServerQueue
                 With drwItem
                     'if the qty picked is not 0 then we just save the qty picked
                     '(no matter dispatch or despatch. if it is dispatch, we basically finish it here. if it is despatch, we finish it when despatch is tried out)
-                    If typServerQueue.ActionEnum = enumAction.PickDespatchTerminate Then
+                    If typServerQueue.ActionEnum = eServerQueueAction.PickDespatchTerminate Then
                         bInsertCustomerOrderMultiPackLine = True
                     Else
                         If drwItem("QtyPicked") <> 0 Then
@@ -279,7 +279,7 @@ Partial Public Class clsServerQueue
 
             ' Terminate leaves the order PartPicked and puts the shipped stock-on-hand quantities
             ' back into reserved stock.
-            If typServerQueue.ActionEnum = enumAction.PickDespatchTerminate Then
+            If typServerQueue.ActionEnum = eServerQueueAction.PickDespatchTerminate Then
                 strSQL.AppendLine(" UPDATE CustomerOrder SET OperationalStatusID = " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.PartPicked, ReturnTypes.NumField1))
                 strSQL.AppendLine(", AssignedToID = 0 ")
                 strSQL.AppendLine(", LastUpdated = getdate() ")
@@ -332,7 +332,7 @@ Partial Public Class clsServerQueue
                 ' reflect the new pick.
                 strSQL.AppendLine(" EXEC dbo.UpdateCustOrdCommitments " & lngOrderID)
 
-                If typServerQueue.ActionEnum = enumAction.PickDespatch Then
+                If typServerQueue.ActionEnum = eServerQueueAction.PickDespatch Then
                     ' The picked status is set only for PickDespatch, after the commitments are
                     ' recalculated.
                     strSQL.AppendLine(" UPDATE CustomerOrder SET OperationalStatusID = " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.PickedAutoComplete, ReturnTypes.NumField1))
@@ -349,7 +349,7 @@ Partial Public Class clsServerQueue
             If bSave = True Then
                 ' The order's product batches are replaced wholesale by the trace-out list read
                 ' earlier.
-                bSave = typConnection.dbcConnector.ExecTransaction("DELETE FROM WMS_ProductBatch WHERE DocumentType = " & enumProductBatchDocType.Customer_Order & " AND DocumentID = " & lngOrderID)
+                bSave = typConnection.dbcConnector.ExecTransaction("DELETE FROM WMS_ProductBatch WHERE DocumentType = " & eWMS_DocumentType.CustomerOrder & " AND DocumentID = " & lngOrderID)
             End If
             If bSave = True Then
                 bSave = clsProductBatch.InsertProductBatches(lstPrdBatch, typConnection, True)
@@ -388,10 +388,10 @@ Partial Public Class clsServerQueue
             End If
 
             'Add Server queue customer order despatch
-            If bSave = True AndAlso clsClientPreferences.GetClientPrefDefaultID("AUTO_DESPATCH_ON_PICKCOMPLETE", typConnection) = clsYesNoVar.Yes(typConnection) AndAlso typServerQueue.ActionEnum = enumAction.PickDespatch Then
+            If bSave = True AndAlso clsClientPreferences.GetClientPrefDefaultID("AUTO_DESPATCH_ON_PICKCOMPLETE", typConnection) = clsYesNoVar.Yes(typConnection) AndAlso typServerQueue.ActionEnum = eServerQueueAction.PickDespatch Then
                 strSQL.Clear()
                 strSQL.AppendLine("INSERT INTO ServerQueue(ReferenceTypeEnum, ReferenceID, UserID, LogWhen, ActionEnum)")
-                strSQL.AppendLine("VALUES(" & ReferenceType.CUSTOMERORDER & ", " & lngOrderID & ", " & typServerQueue.UserID & ", GetDate(), " & enumAction.CustomerOrderDespatch & ")")
+                strSQL.AppendLine("VALUES(" & ReferenceType.CUSTOMERORDER & ", " & lngOrderID & ", " & typServerQueue.UserID & ", GetDate(), " & eServerQueueAction.CustomerOrderDespatch & ")")
                 bSave = typConnection.dbcConnector.ExecSQL(strSQL.ToString)
             End If
 

@@ -41,7 +41,7 @@ Partial Public Class clsServerQueue
                 Dim dtrDataRow As DataRow = dstDataSet.Tables(0).Rows(i)
 
                 typProductBatch = New cls_WMS_ProductBatch
-                typProductBatch.DocumentType = DocumentType.Cust_Order
+                typProductBatch.DocumentType = eWMS_DocumentType.CustomerOrder
                 typProductBatch.DocumentID = typServerQueue.ReferenceID
                 typProductBatch.ProductID = dtrDataRow("ProductID")
                 typProductBatch.SerialBatch = dtrDataRow("SerialBatch").ToString

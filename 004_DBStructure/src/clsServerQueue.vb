@@ -326,7 +326,7 @@ Partial Public Class clsServerQueue
             ' eStockOrderAction values.
             Select Case typServerQueue.ActionEnum
                 'Pick Action
-                Case eStockOrderAction.Pick, eStockOrderAction.AutoPick
+                Case eServerQueueAction.Pick, eServerQueueAction.AutoPick
                     bReturn = ProcessCustomerOrderPick(typServerQueue, typConnection, bRemoveFromServerQueue)
                     ' The entry is added for repricing only when the pick succeeded and also
                     ' reported that it should be removed.
@@ -335,7 +335,7 @@ Partial Public Class clsServerQueue
                     End If
 
                     'Despatch any currently pending and having print types of Autoprint for the printer
-                Case eStockOrderAction.Despatch
+                Case eServerQueueAction.Despatch
                     bReturn = DespatchCustOrder(typServerQueue, typConnection, typRePriceConsignment)
 
                 ' An unhandled action returns False, so the entry is retried and counted

@@ -221,6 +221,232 @@ Partial Public Class clsStockOrder
     End Sub
 #End Region
 
+#Region "SQL"
+    ''' <summary>
+    ''' The SELECT of [StockOrder] rows with every column Populate_StockOrderList reads;
+    ''' sSearchClause is appended as it stands (its own WHERE / ORDER BY).
+    ''' </summary>
+    Public Shared Function GetSQL_StockOrder(typConnection As LANTAVIA.Interfaces.IConnectionVars, Optional sSearchClause As String = "") As String
+        Dim sSQL As String = ""
+        Try
+            sSQL = " SELECT [StockOrder].* FROM [StockOrder] " & sSearchClause
+        Catch ex As Exception
+            sSQL = "EXEC LogCriticalError '" & System.Reflection.MethodBase.GetCurrentMethod().Name & "'"
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return sSQL
+    End Function
+
+    ' A date column's value: NULL for a date never set.
+    Private Shared Function Date2SQLOrNull(dteValue As Date, typConnection As LANTAVIA.Interfaces.IConnectionVars) As String
+        If dteValue = Date.MinValue Then Return "NULL"
+        Return typConnection.dbcConnector.Date2SQL(dteValue)
+    End Function
+
+    ''' <summary>
+    ''' The UPDATE of the order's header row; LastUpdated and LastUserID take the time and the
+    ''' connection's user.
+    ''' </summary>
+    Public Shared Function GetSQL_Update_StockOrder(typStockOrder As cls_StockOrder, typConnection As LANTAVIA.Interfaces.IConnectionVars) As String
+        Dim sSQL As String = ""
+        Try
+            With typStockOrder
+                sSQL = " UPDATE [StockOrder] SET "
+                sSQL &= "  [LastUpdated] = GETDATE() "
+                sSQL &= ", [LastUserID] = " & typConnection.chlHandler.UserID
+                sSQL &= ", [OrderNo] = " & typConnection.dbcConnector.Str2SQL(.OrderNo)
+                sSQL &= ", [BackOrderNo] = " & typConnection.dbcConnector.Str2SQL(.BackOrderNo)
+                sSQL &= ", [PrincipalName] = " & typConnection.dbcConnector.Str2SQL(.PrincipalName)
+                sSQL &= ", [PrincipalContact] = " & typConnection.dbcConnector.Str2SQL(.PrincipalContact)
+                sSQL &= ", [PrincipalTelephone] = " & typConnection.dbcConnector.Str2SQL(.PrincipalTelephone)
+                sSQL &= ", [PrincipalFax] = " & typConnection.dbcConnector.Str2SQL(.PrincipalFax)
+                sSQL &= ", [SupplierName] = " & typConnection.dbcConnector.Str2SQL(.SupplierName)
+                sSQL &= ", [SupplierContact] = " & typConnection.dbcConnector.Str2SQL(.SupplierContact)
+                sSQL &= ", [SupplierTelephone] = " & typConnection.dbcConnector.Str2SQL(.SupplierTelephone)
+                sSQL &= ", [SupplierFax] = " & typConnection.dbcConnector.Str2SQL(.SupplierFax)
+                sSQL &= ", [ReceiverName] = " & typConnection.dbcConnector.Str2SQL(.ReceiverName)
+                sSQL &= ", [ReceiverContact] = " & typConnection.dbcConnector.Str2SQL(.ReceiverContact)
+                sSQL &= ", [ReceiverTelephone] = " & typConnection.dbcConnector.Str2SQL(.ReceiverTelephone)
+                sSQL &= ", [ShipVia] = " & typConnection.dbcConnector.Str2SQL(.ShipVia)
+                sSQL &= ", [Reference] = " & typConnection.dbcConnector.Str2SQL(.Reference)
+                sSQL &= ", [Instructions] = " & typConnection.dbcConnector.Str2SQL(.Instructions)
+                sSQL &= ", [OrderNotes] = " & typConnection.dbcConnector.Str2SQL(.OrderNotes)
+                sSQL &= ", [DeliveryDocketNo] = " & typConnection.dbcConnector.Str2SQL(.DeliveryDocketNo)
+                sSQL &= ", [ReceiptNotes] = " & typConnection.dbcConnector.Str2SQL(.ReceiptNotes)
+                sSQL &= ", [SupplierInvoiceNo] = " & typConnection.dbcConnector.Str2SQL(.SupplierInvoiceNo)
+                sSQL &= ", [JobReference] = " & typConnection.dbcConnector.Str2SQL(.JobReference)
+                sSQL &= ", [CustomerReference] = " & typConnection.dbcConnector.Str2SQL(.CustomerReference)
+                sSQL &= ", [CustomerDocRef] = " & typConnection.dbcConnector.Str2SQL(.CustomerDocRef)
+                sSQL &= ", [ExternalOrderType] = " & typConnection.dbcConnector.Str2SQL(.ExternalOrderType)
+                sSQL &= ", [ExternalInvoiceStatus] = " & typConnection.dbcConnector.Str2SQL(.ExternalInvoiceStatus)
+                sSQL &= ", [UserDefined1] = " & typConnection.dbcConnector.Str2SQL(.UserDefined1)
+                sSQL &= ", [UserDefined2] = " & typConnection.dbcConnector.Str2SQL(.UserDefined2)
+                sSQL &= ", [UserDefined3] = " & typConnection.dbcConnector.Str2SQL(.UserDefined3)
+                sSQL &= ", [PrincipalID] = " & Str(CDbl(.PrincipalID))
+                sSQL &= ", [PrincipalManFlag] = " & Str(CDbl(.PrincipalManFlag))
+                sSQL &= ", [PrincipalSenderID] = " & Str(CDbl(.PrincipalSenderID))
+                sSQL &= ", [PrincipalAddressID] = " & Str(CDbl(.PrincipalAddressID))
+                sSQL &= ", [SupplierID] = " & Str(CDbl(.SupplierID))
+                sSQL &= ", [SupplierManFlag] = " & Str(CDbl(.SupplierManFlag))
+                sSQL &= ", [SupplierAddressID] = " & Str(CDbl(.SupplierAddressID))
+                sSQL &= ", [WarehouseID] = " & Str(CDbl(.WarehouseID))
+                sSQL &= ", [ReceiverManFlag] = " & Str(CDbl(.ReceiverManFlag))
+                sSQL &= ", [ReceiverAddressID] = " & Str(CDbl(.ReceiverAddressID))
+                sSQL &= ", [AllowEarlyFlag] = " & Str(CDbl(.AllowEarlyFlag))
+                sSQL &= ", [AllowPartialFlag] = " & Str(CDbl(.AllowPartialFlag))
+                sSQL &= ", [CustomerOrderID] = " & Str(CDbl(.CustomerOrderID))
+                sSQL &= ", [OrderTypeID] = " & Str(CDbl(.OrderTypeID))
+                sSQL &= ", [EnteredByID] = " & Str(CDbl(.EnteredByID))
+                sSQL &= ", [PrintedFlag] = " & Str(CDbl(.PrintedFlag))
+                sSQL &= ", [CurrencyID] = " & Str(CDbl(.CurrencyID))
+                sSQL &= ", [BuyExchangeRate] = " & Str(CDbl(.BuyExchangeRate))
+                sSQL &= ", [SellExchangeRate] = " & Str(CDbl(.SellExchangeRate))
+                sSQL &= ", [StatusID] = " & Str(CDbl(.StatusID))
+                sSQL &= ", [FinancialStatusID] = " & Str(CDbl(.FinancialStatusID))
+                sSQL &= ", [ReceiptedByID] = " & Str(CDbl(.ReceiptedByID))
+                sSQL &= ", [SubTotal] = " & Str(CDbl(.SubTotal))
+                sSQL &= ", [TotalExtraCharges] = " & Str(CDbl(.TotalExtraCharges))
+                sSQL &= ", [Tax] = " & Str(CDbl(.Tax))
+                sSQL &= ", [TotalAmount] = " & Str(CDbl(.TotalAmount))
+                sSQL &= ", [WebUserID] = " & Str(CDbl(.WebUserID))
+                sSQL &= ", [ChargeZoneID] = " & Str(CDbl(.ChargeZoneID))
+                sSQL &= ", [OverseasOrder] = " & Str(CDbl(.OverseasOrder))
+                sSQL &= ", [AssignedToID] = " & Str(CDbl(.AssignedToID))
+                sSQL &= ", [ImportedFlag] = " & Str(CDbl(.ImportedFlag))
+                sSQL &= ", [RequiresPickup] = " & Str(CDbl(.RequiresPickup))
+                sSQL &= ", [ConsignmentID] = " & Str(CDbl(.ConsignmentID))
+                sSQL &= ", [ChargeTypeID] = " & Str(CDbl(.ChargeTypeID))
+                sSQL &= ", [AllItemsScanned] = " & Str(CDbl(.AllItemsScanned))
+                sSQL &= ", [IsStockReturn] = " & Str(CDbl(.IsStockReturn))
+                sSQL &= ", [ReleaseForReceipt] = " & Str(CDbl(.ReleaseForReceipt))
+                sSQL &= ", [PickupNotificationSent] = " & Str(CDbl(.PickupNotificationSent))
+                sSQL &= ", [HaveEmailedFlag] = " & Str(CDbl(.HaveEmailedFlag))
+                sSQL &= ", [IsTransfer] = " & Str(CDbl(.IsTransfer))
+                sSQL &= ", [GradeID] = " & Str(CDbl(.GradeID))
+                sSQL &= ", [OrderDate] = " & Date2SQLOrNull(.OrderDate, typConnection)
+                sSQL &= ", [DateWanted] = " & Date2SQLOrNull(.DateWanted, typConnection)
+                sSQL &= ", [ETADate] = " & Date2SQLOrNull(.ETADate, typConnection)
+                sSQL &= ", [ReceiptDate] = " & Date2SQLOrNull(.ReceiptDate, typConnection)
+                sSQL &= ", [PickupDate] = " & Date2SQLOrNull(.PickupDate, typConnection)
+                sSQL &= ", [EDIResponsePrincipalWH] = " & typConnection.dbcConnector.Str2SQL(.PrincipalWHCode)
+                sSQL &= " WHERE [ID] = " & .ID
+            End With
+        Catch ex As Exception
+            sSQL = "EXEC LogCriticalError '" & System.Reflection.MethodBase.GetCurrentMethod().Name & "'"
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return sSQL
+    End Function
+#End Region
+
+    ''' <summary>
+    ''' The name of the quantity that counts for the order as it stands: "QtyReceived" once it is
+    ''' receipted (STOCK_ORDER_STATUS 2), or, for a line (lLineIndex 0 or more), once that line has
+    ''' a received quantity; else "QtyOrdered".
+    ''' </summary>
+    Public Function StatusQuantity(typStockOrder As cls_StockOrder, typConnection As LANTAVIA.Interfaces.IConnectionVars, Optional lLineIndex As Integer = -1) As String
+        Try
+            If typStockOrder.StatusID = clsParamVar.GetID(typConnection, "STOCK_ORDER_STATUS", 2, ReturnTypes.ID, False) Then Return "QtyReceived"
+            If lLineIndex >= 0 AndAlso typStockOrder.StockOrderLines IsNot Nothing AndAlso lLineIndex < typStockOrder.StockOrderLines.Length AndAlso
+               typStockOrder.StockOrderLines(lLineIndex).QtyReceived > 0 Then Return "QtyReceived"
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return "QtyOrdered"
+    End Function
+
+    ''' <summary>
+    ''' The order's total number of items: the sum of its lines' received quantities once it is
+    ''' receipted, else of their ordered quantities (StatusQuantity).
+    ''' </summary>
+    Public Shared Function GetTotalItems(typStockOrder As cls_StockOrder, typConnection As LANTAVIA.Interfaces.IConnectionVars) As Integer
+        Try
+            If typStockOrder.StockOrderLines Is Nothing Then Return 0
+            Dim bReceived As Boolean = (New clsStockOrder().StatusQuantity(typStockOrder, typConnection) = "QtyReceived")
+            Return CInt(typStockOrder.StockOrderLines.Sum(Function(typLine) If(bReceived, typLine.QtyReceived, typLine.QtyOrdered)))
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return 0
+    End Function
+
+    ' The header columns a back order copies from its order.
+    Private Shared ReadOnly _sBackOrderColumns As String() = {"OrderNo", "PrincipalID", "PrincipalManFlag", "PrincipalSenderID", "PrincipalName", "PrincipalAddressID", "PrincipalContact",
+        "PrincipalTelephone", "PrincipalFax", "SupplierID", "SupplierManFlag", "SupplierName", "SupplierAddressID", "SupplierContact", "SupplierTelephone", "SupplierFax", "WarehouseID",
+        "ReceiverManFlag", "ReceiverName", "ReceiverAddressID", "ReceiverContact", "ReceiverTelephone", "OrderDate", "DateWanted", "AllowEarlyFlag", "AllowPartialFlag", "ShipVia",
+        "CustomerOrderID", "Reference", "OrderTypeID", "EnteredByID", "PrintedFlag", "CurrencyID", "BuyExchangeRate", "SellExchangeRate", "ETADate", "Instructions", "OrderNotes",
+        "LastUserID", "WebUserID", "ChargeZoneID", "OverseasOrder", "AssignedToID", "ImportedFlag", "SupplierInvoiceNo", "JobReference", "RequiresPickup", "CustomerReference",
+        "ChargeTypeID", "AllItemsScanned", "CustomerDocRef", "IsStockReturn", "ReleaseForReceipt", "PickupNotificationSent", "ExternalOrderType", "EDIResponsePrincipalWH",
+        "PickupDate", "ExternalInvoiceStatus", "HaveEmailedFlag", "UserDefined1", "UserDefined2", "UserDefined3", "IsTransfer", "GradeID"}
+
+    ''' <summary>
+    ''' Creates, in the caller's open transaction, the back order of what the order has not
+    ''' received: a copy of its header with the next BackOrderNo of the OrderNo, entered again
+    ''' (STOCK_ORDER_STATUS 1, STOCK_ORDER_FIN_STATUS 1) with no totals, and one line per line
+    ''' still short, ordering the quantity outstanding. True when nothing is outstanding.
+    ''' </summary>
+    Private Shared Function CreateBackOrder(typStockOrder As cls_StockOrder, typRePriceConsignment As IRepriceConsignment, typConnection As LANTAVIA.Interfaces.IConnectionVars) As Boolean
+        Try
+            Dim typBackOrder As New cls_StockOrder
+            Dim lstLines As New List(Of cls_StockOrderLine)
+            For Each typLine As cls_StockOrderLine In typStockOrder.StockOrderLines
+                If typLine._IsDeleted OrElse typLine.QtyOrdered <= typLine.QtyReceived Then Continue For
+                Dim dOutstanding As Double = typLine.QtyOrdered - typLine.QtyReceived
+                lstLines.Add(New cls_StockOrderLine With {
+                    .LineNumber = typLine.LineNumber, .ProductID = typLine.ProductID, .ProductUOMID = typLine.ProductUOMID, .QtyOrdered = dOutstanding,
+                    .SOHQtyOrdered = If(typLine.QtyOrdered = 0, 0, typLine.SOHQtyOrdered * dOutstanding / typLine.QtyOrdered), .QtyConfirmed = dOutstanding,
+                    .SOHQtyConfirmed = If(typLine.QtyOrdered = 0, 0, typLine.SOHQtyOrdered * dOutstanding / typLine.QtyOrdered), .OriginalDate = typLine.OriginalDate,
+                    .ETADate = typLine.ETADate, .CustomerOrderID = typLine.CustomerOrderID, .JobNoID = typLine.JobNoID, .OrigStockOrderLineID = typLine.ID,
+                    .ServiceID = typLine.ServiceID, .ServiceUOMID = typLine.ServiceUOMID, .TaxID = typLine.TaxID, .UnitCost = typLine.UnitCost, .Notes = typLine.Notes,
+                    .ProductDesc = typLine.ProductDesc, .CustomerLineRef = typLine.CustomerLineRef, .CustomerOrderedProductCode = typLine.CustomerOrderedProductCode,
+                    .CustomerPONumber = typLine.CustomerPONumber, .CustomerProductCode = typLine.CustomerProductCode, .CustomerLineNo = typLine.CustomerLineNo,
+                    .ExternalCustomerCode = typLine.ExternalCustomerCode})
+            Next
+            If lstLines.Count = 0 Then Return True
+
+            ' The next back order number of the order number, as wide as the current one.
+            Dim htParameters As New Hashtable
+            Dim iNext As Integer = 0
+            Dim dtsNumbers As DataSet = typConnection.dbcConnector.GetDataSet("SELECT BackOrderNo FROM StockOrder WHERE OrderNo = " & typConnection.dbcConnector.Str2SQL(typStockOrder.OrderNo))
+            If typConnection.dbcConnector.DatasetIsEmpty(dtsNumbers) = TrueFalseErrorType._False Then
+                For Each row As DataRow In dtsNumbers.Tables(0).Rows
+                    iNext = Math.Max(iNext, CInt(Val(row.Item("BackOrderNo").ToString)) + 1)
+                Next
+            End If
+            htParameters("@ID") = typStockOrder.ID
+            htParameters("@BackOrderNo") = CStr(iNext).PadLeft(Math.Max(2, typStockOrder.BackOrderNo.Length), "0"c)
+            htParameters("@StatusID") = clsParamVar.GetID(typConnection, "STOCK_ORDER_STATUS", 1, ReturnTypes.ID, False)
+            htParameters("@FinancialStatusID") = clsParamVar.GetID(typConnection, "STOCK_ORDER_FIN_STATUS", 1, ReturnTypes.ID, False)
+            Dim sColumns As String = "[" & String.Join("], [", _sBackOrderColumns) & "]"
+            Dim sSQL As String = " INSERT INTO [StockOrder] (" & sColumns & ", [BackOrderNo], [StatusID], [FinancialStatusID], [ReceiptedByID], [ReceiptNotes], [DeliveryDocketNo], " &
+                                 " [SubTotal], [TotalExtraCharges], [Tax], [TotalAmount], [ConsignmentID], [DateEntered], [LastUpdated]) " &
+                                 " SELECT " & sColumns & ", @BackOrderNo, @StatusID, @FinancialStatusID, 0, '', '', 0, 0, 0, 0, 0, GETDATE(), GETDATE() FROM [StockOrder] WHERE [ID] = @ID "
+            If Not typConnection.dbcConnector.ExecTransaction(sSQL, htParameters) Then Return False
+
+            typBackOrder.ID = typConnection.dbcConnector.Identity
+            typBackOrder.StockOrderLines = lstLines.ToArray
+            Return clsStockOrderLine.SaveStockOrderLines(typBackOrder, False, typConnection)
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' On the receipt of an order raised for a customer order, flags that customer order for
+    ''' re-allocation (NeedsReAllocationFlag), so the server's re-allocation queue reserves the
+    ''' stock just received for it. In the caller's open transaction.
+    ''' </summary>
+    Private Shared Function UpdateCustomerOrderReservations(typStockOrder As cls_StockOrder, typConnection As LANTAVIA.Interfaces.IConnectionVars, typRePriceConsignment As IRepriceConsignment) As Boolean
+        Try
+            Dim htParameters As New Hashtable From {{"@Flag", CInt(YesNoType.Yes)}, {"@CustomerOrderID", typStockOrder.CustomerOrderID}}
+            Return typConnection.dbcConnector.ExecTransaction("UPDATE [CustomerOrder] SET [NeedsReAllocationFlag] = @Flag WHERE [ID] = @CustomerOrderID", htParameters)
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return False
+    End Function
+
 #Region " Update "
 
     ''' <summary>

@@ -2,6 +2,7 @@ Imports System.Text
 Imports CentralHandlerLibrary.clsCentralHandler
 Imports System.Web
 Imports DBConnector.clsDBBase
+Imports DBStructure.clsParamVar
 Imports LANTAVIA.Enums
 Imports LANTAVIA.Entities
 Imports LANTAVIA.Interfaces
@@ -253,7 +254,7 @@ Partial Public Class clsStockSnapshot
             sSQL += " WHERE WMS_StockTransaction.PrincipalID = " & typPrincipal.ID & vbNewLine
             ' A null DocumentDate fails this comparison, so such transactions are not copied.
             sSQL += " AND WMS_StockTransaction.DocumentDate < " & typConnection.dbcConnector.Date2SQL(dteLastWeek) & vbNewLine
-            sSQL += " AND WMS_BinLocation.BinTypeID <> " & GetID(typConnection, "WMS_BIN_LOCATION_TYPE", WMS_BIN_LOCATION_TYPE.LOADING_BAY, ReturnTypes.ID, False) 'Exluded transactions not supposed to be charged(Loading bay for now )
+            sSQL += " AND WMS_BinLocation.BinTypeID <> " & GetID(typConnection, "WMS_BIN_LOCATION_TYPE", BinLocationType.LOADING_BAY, ReturnTypes.ID, False) 'Exluded transactions not supposed to be charged(Loading bay for now )
             ' The latest GeneratedDate from another snapshot of this principal marks the cut-off.
             ' The warehouse condition sits inside this subquery but refers to the outer
             ' transaction, so it still filters transactions.

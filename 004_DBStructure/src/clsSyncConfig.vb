@@ -976,7 +976,7 @@ Public Class clsSyncConfig
                         If Val(drInvoiceRow.Item("FirstTransID").ToString) <= 0 Then
                             'Not updated yet
                             typInvoiceHeader.InvoiceUpdated = YesNoType.No
-                            typInvoiceHeader.StatusID = clsParamVar.GetID(typConnection, "INVOICE_STATUS", InvoiceStatus.Unauthorised)
+                            typInvoiceHeader.StatusID = clsParamVar.GetID(typConnection, "INVOICE_STATUS", eInvoiceStatus.Entered)
                             Dim typInvoiceUpdate As cls_InvoiceUpdate = clsInvoiceUpdate.GetInvoiceUpdateFromInvoice(typInvoiceHeader.ID, typConnection, typInvoiceHeader, False)
                             typInvoiceUpdate.BAS_Detail = New cls_FMS_BAS_Detail() {} ' to ensure we pick up the generated items / main ones will only be added based on the credit note BAS (if exists)
                             clsInvoiceUpdate.InvoiceUpdate(typInvoiceUpdate, False, typConnection, True)
@@ -1150,9 +1150,9 @@ Public Class clsSyncConfig
             sbSQL.AppendLine("INNER JOIN (")
             sbSQL.AppendLine(GetSQL_GUIDValues(lstProcessResults))
             sbSQL.AppendLine(") AS RESULTS(GUID) ON RESULTS.GUID = SalesOrderLine.GUID ")
-            sbSQL.AppendLine(" WHERE SalesOrder.OperationalStatusID IN (" & clsParamVar.GetID(typConnection, "SALES_ORDER_PHYSICAL_STATUS", SalesOrderStatus.GoodsDespatched))
-            sbSQL.AppendLine("," & clsParamVar.GetID(typConnection, "SALES_ORDER_PHYSICAL_STATUS", SalesOrderStatus.DispatchAdviceReceived))
-            sbSQL.AppendLine("," & clsParamVar.GetID(typConnection, "SALES_ORDER_PHYSICAL_STATUS", SalesOrderStatus.PartDispatched))
+            sbSQL.AppendLine(" WHERE SalesOrder.OperationalStatusID IN (" & clsParamVar.GetID(typConnection, "SALES_ORDER_PHYSICAL_STATUS", eSalesOrdPhysicalStatus.Despatched))
+            sbSQL.AppendLine("," & clsParamVar.GetID(typConnection, "SALES_ORDER_PHYSICAL_STATUS", eSalesOrdPhysicalStatus.DispatchAdviceReceived))
+            sbSQL.AppendLine("," & clsParamVar.GetID(typConnection, "SALES_ORDER_PHYSICAL_STATUS", eSalesOrdPhysicalStatus.PARTIAL_DESPATCH))
             sbSQL.AppendLine(")")
 
             typConnection.dbcConnector.ExecSQL(sbSQL.ToString)
@@ -1206,7 +1206,7 @@ Public Class clsSyncConfig
                 stbSQL.AppendLine(" FROM PurchaseOrderLine")
                 stbSQL.AppendLine(" INNER JOIN PurchaseOrder ON PurchaseOrder.ID = PurchaseOrderLine.PurchaseOrderID ")
                 stbSQL.AppendLine(" WHERE PurchaseOrder.PostProcessed = 0 ")
-                stbSQL.AppendLine(" AND PurchaseOrder.OrderTypeID = " & clsParamVar.GetID(typConnection, "PURCHASE_ORDER_TYPE", PurchaseOrderType.TransferWHpoLine))
+                stbSQL.AppendLine(" AND PurchaseOrder.OrderTypeID = " & clsParamVar.GetID(typConnection, "PURCHASE_ORDER_TYPE", ePurchaseOrderType.StockTransfer))
                 stbSQL.AppendLine(" AND PurchaseOrderLine.QtyOrdered <> PurchaseOrderLine.QtyReceived ")
                 stbSQL.AppendLine(" AND PurchaseOrder.StatusID = " & clsParamVar.GetID(typConnection, "PURCHASE_ORDER_STATUS", ePurchaseOrderStatus.AllocatedToHeader))
                 stbSQL.AppendLine(" AND PurchaseOrderLine.GUID = '" & typProcessResult.GUID.ToString & "'")
@@ -1257,7 +1257,7 @@ Public Class clsSyncConfig
             stbSQL.AppendLine(" INNER JOIN (")
             stbSQL.AppendLine(GetSQL_GUIDValues(lstProcessResults))
             stbSQL.AppendLine(") AS RESULTS(GUID) ON RESULTS.GUID = PurchaseOrderLine.GUID ")
-            stbSQL.AppendLine(" WHERE PurchaseOrder.OrderTypeID = " & clsParamVar.GetID(typConnection, "PURCHASE_ORDER_TYPE", PurchaseOrderType.TransferWHpoLine))
+            stbSQL.AppendLine(" WHERE PurchaseOrder.OrderTypeID = " & clsParamVar.GetID(typConnection, "PURCHASE_ORDER_TYPE", ePurchaseOrderType.StockTransfer))
             stbSQL.AppendLine(" AND PurchaseOrderLine.LocalLandedUnitCost <> SalesOrderLine.UnitCost ")
             blnCommitOK = typConnection.dbcConnector.ExecSQL(stbSQL.ToString)
 
@@ -1633,7 +1633,7 @@ Public Class clsSyncConfig
                     'Need to ensure the Postprocessing has been done
                     If Val(dtsResults.Tables(0).Rows(row).Item("FirstTransID").ToString) = 0 Then
                         typDebtorJournal = clsDebtorJournal.Populate_FMS_DebtorJournal(dtsResults, typConnection, row)
-                        typDebtorJournal.StatusID = clsParamVar.GetID(typConnection, "JOURNAL_STATUS", JournalStatus.Unauthorised)
+                        typDebtorJournal.StatusID = clsParamVar.GetID(typConnection, "JOURNAL_STATUS", eJournalStatus.Entered)
                         If debtJournUpd.UpdateJournal(typDebtorJournal.ID, False, typDebtorJournal, False) = False Then
                             blnCommitOk = False
                         End If

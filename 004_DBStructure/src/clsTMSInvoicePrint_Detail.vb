@@ -504,7 +504,7 @@ Public Class clsTMSInvoicePrint_Detail
             ' Without a linked invoice %CreditInvoiceNo% is left empty.
             If _typInvoice.CreditNotesInvoiceID > 0 Then
                 Dim clsInv As New clsInvoice
-                clsInv.GetDetails(_typInvoice.CreditNotesInvoiceID, sCreditInvoiceNo, , , , , _typConnection.chlHandler)
+                clsInv.GetDetails(_typInvoice.CreditNotesInvoiceID, sCreditInvoiceNo, "", "", "", AdvancedTextBox.eSearchField.ID, _typConnection.chlHandler)
             End If
 
             If _bIsCreditNote Then

@@ -400,7 +400,7 @@ Partial Public Class clsTMSPOD
                 _typConsignmentDefaults = New clsDefaultValueVar(typConnection, "CONSIGNMENT")
             End If
 
-            If Val(_typConsignmentDefaults.GetValue("PDAPOD_PRINTTOFILE")) = Val(clsYesNoVar.GetValue(typConnection, YesNoType.Yes)) Then
+            If Val(_typConsignmentDefaults.GetValue("PDAPOD_PRINTTOFILE", EnumReturnValue.ID)) = Val(clsYesNoVar.GetValue(typConnection, YesNoType.Yes)) Then
                 ' The location and filename format are read once and cached for the process. An
                 ' empty location causes a fresh lookup on the next call.
                 If _sPODPrintLocation = "" Then
@@ -477,7 +477,7 @@ Partial Public Class clsTMSPOD
             End If
 
             'Check default and send email to customer
-            If Val(_typConsignmentDefaults.GetValue("EMAILPODTOCUSTOMER")) = Val(clsYesNoVar.GetValue(typConnection, YesNoType.Yes)) Then
+            If Val(_typConsignmentDefaults.GetValue("EMAILPODTOCUSTOMER", EnumReturnValue.ID)) = Val(clsYesNoVar.GetValue(typConnection, YesNoType.Yes)) Then
                 Using typPOD = New clsEmailLog.ConsignmentPOD(typConnection)
                     Dim lstConID As New List(Of Long)
                     For Each lngPOD As Long In lstPODIDs

@@ -336,10 +336,10 @@ Partial Public Class clsTMS_Manifest
             If SetManifestToInTransit Then
 
                 'Create In Transit Events for Deliveries
-                clsEvent.CreateInTransitEventsForManifestDeliveries(lManifestID, 0, 0, typConnection)
+                clsEvent.CreateInTransitEventsForManifestDeliveries(lManifestID, 0, 0, typConnection, typConnection.dbcConnector.IsInTransaction)
 
                 'Create In Transit Events for PickUps
-                clsEvent.CreateInTransitEventsForManifestPickups(lManifestID, 0, 0, typConnection)
+                clsEvent.CreateInTransitEventsForManifestPickups(lManifestID, 0, 0, typConnection, typConnection.dbcConnector.IsInTransaction)
 
                 'Call to base to send deliveries notifications
                 Using clsItem As New clsEmailLog.ConsignmentInTransitAlert(typConnection)

@@ -481,4 +481,342 @@ Partial Public Class clsTMS_Manifest
 
 #End Region
 
+#Region "Current planning records"
+
+    ''' <summary>
+    ''' The current planning record (actually in, not yet out) of the item line with this barcode,
+    ''' or of the unsplit consignment with this number, at the depot; bAnyLocationType and
+    ''' bAnyDepot drop the location type and the depot from the match. Columns CurrentPlanningID,
+    ''' ConsignmentID, CNItemLineID, LocationReferenceTypeID, LocationReferenceID,
+    ''' TransportPackageID, FreightTypeID. Nothing when none matches.
+    ''' </summary>
+    Public Shared Function GetCurrentPlanningRecordDataRow(ByVal sBarcode As String, ByVal iDepotID As Long, ByVal typConnectionVars As IConnectionVars,
+                                                           Optional ByVal bAnyLocationType As Boolean = False, Optional ByVal bAnyDepot As Boolean = False) As DataRow
+        Dim sLocation As String = ""
+        If Not bAnyLocationType Then sLocation &= " AND P.[LocationReferenceTypeID] = " & clsParamVar.GetID(typConnectionVars, "TRACKING_LOCATION", CInt(e_LocationReferenceType.Depot), ReturnTypes.NumField1, False)
+        If Not bAnyDepot Then sLocation &= " AND P.[LocationReferenceID] = " & iDepotID
+        Return GetPlanningRecordDataRow(sBarcode, 0, sLocation, typConnectionVars)
+    End Function
+
+    ''' <summary>
+    ''' The current planning record on the manifest (location type Manifest) of the item line with
+    ''' this barcode, or of the unsplit consignment with this number; Nothing when none.
+    ''' </summary>
+    Public Shared Function GetCurrentManifestLinePlanningRecord(ByVal sBarcode As String, ByVal lManifestID As Long, ByVal typConnection As IConnectionVars) As DataRow
+        Return GetPlanningRecordDataRow(sBarcode, 0, " AND P.[LocationReferenceTypeID] = " & clsParamVar.GetID(typConnection, "TRACKING_LOCATION", CInt(e_LocationReferenceType.Manifest), ReturnTypes.NumField1, False) &
+                                                     " AND P.[LocationReferenceID] = " & lManifestID, typConnection)
+    End Function
+
+    ''' <summary>
+    ''' As GetCurrentManifestLinePlanningRecord, for the item lines of the transport package when a
+    ''' package ID is given.
+    ''' </summary>
+    Public Shared Function GetManifestLineDataRow(ByVal sBarcode As String, ByVal lManifestID As Long, ByVal typConnection As IConnectionVars, ByVal lTransportPackageID As Long) As DataRow
+        Return GetPlanningRecordDataRow(sBarcode, lTransportPackageID, " AND P.[LocationReferenceTypeID] = " & clsParamVar.GetID(typConnection, "TRACKING_LOCATION", CInt(e_LocationReferenceType.Manifest), ReturnTypes.NumField1, False) &
+                                                                         " AND P.[LocationReferenceID] = " & lManifestID, typConnection)
+    End Function
+
+    ''' <summary>
+    ''' The current planning record of the transport package itself (ConsignmentID 0) at the depot;
+    ''' Nothing when none.
+    ''' </summary>
+    Public Shared Function GetCurrentTransportPackagePlanningID(ByVal lTransportPackageID As Long, ByVal lDepotID As Long, ByVal typConnection As IConnectionVars) As DataRow
+        Dim sSQL As String = "SELECT TOP 1 P.[ID] AS [CurrentPlanningID], P.[ConsignmentID], P.[CNItemLineID], P.[LocationReferenceTypeID], P.[LocationReferenceID], P.[TransportPackageID], 0 AS [FreightTypeID] " &
+                             " FROM [TMS_ConsignmentPlanning] AS P WHERE P.[ConsignmentID] = 0 AND P.[TransportPackageID] = " & lTransportPackageID &
+                             " AND P.[InActualFlag] = 1 AND P.[OutActualFlag] = 0 AND P.[LocationReferenceID] = " & lDepotID & " ORDER BY P.[ID] DESC"
+        Return GetFirstRow(sSQL, typConnection)
+    End Function
+
+    Private Shared Function GetPlanningRecordDataRow(ByVal sBarcode As String, ByVal lTransportPackageID As Long, ByVal sLocation As String, ByVal typConnection As IConnectionVars) As DataRow
+        Dim sMatch As String
+        If lTransportPackageID > 0 Then
+            sMatch = " P.[CNItemLineID] IN (SELECT [CNItemLineID] FROM [TMS_TransportPackageLine] WHERE [TransportPackageID] = " & lTransportPackageID & ")"
+        Else
+            Dim sBarcodeSQL As String = typConnection.dbcConnector.Str2SQL(If(sBarcode, ""))
+            sMatch = " ((P.[CNItemLineID] > 0 AND I.[Barcode] = " & sBarcodeSQL & ") OR (P.[CNItemLineID] = 0 AND CN.[Consignment_Number] = " & sBarcodeSQL & "))"
+        End If
+        Dim sSQL As String = "SELECT TOP 1 P.[ID] AS [CurrentPlanningID], P.[ConsignmentID], P.[CNItemLineID], P.[LocationReferenceTypeID], P.[LocationReferenceID], P.[TransportPackageID], CN.[FreightTypeID] " &
+                             " FROM [TMS_ConsignmentPlanning] AS P INNER JOIN [TMS_Consignment] AS CN ON CN.[ID] = P.[ConsignmentID] " &
+                             " LEFT JOIN [TMS_CNItemLine] AS I ON I.[ID] = P.[CNItemLineID] " &
+                             " WHERE P.[InActualFlag] = 1 AND P.[OutActualFlag] = 0 AND " & sMatch & sLocation & " ORDER BY P.[ID] DESC"
+        Return GetFirstRow(sSQL, typConnection)
+    End Function
+
+    Private Shared Function GetFirstRow(ByVal sSQL As String, ByVal typConnection As IConnectionVars) As DataRow
+        Try
+            Dim dtsRows As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+            Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsRows)
+                Case TrueFalseErrorType.False
+                    Return dtsRows.Tables(0).Rows(0)
+                Case TrueFalseErrorType.Error
+                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+            End Select
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return Nothing
+    End Function
+#End Region
+
+
+#Region "Order positions, audit and consolidated repricing"
+
+    ''' <summary>
+    ''' Renumbers the manifest's lines 1, 2, 3... in order position order, so that the line just
+    ''' placed at iOrderPosition (lManifestLineID, or the line made from that planning record) comes
+    ''' before any line that already held that position.
+    ''' </summary>
+    Public Shared Function CheckOrderPosition(ByVal iOrderPosition As Integer, ByVal lManifestLineID As Long, ByVal lManifestID As Long, ByVal typConnection As IConnectionVars) As Boolean
+        Try
+            Dim sSQL As String = "UPDATE ML SET ML.[OrderPosition] = X.[RN] FROM [TMS_ManifestLine] AS ML INNER JOIN " &
+                                 " (SELECT [ID], ROW_NUMBER() OVER (ORDER BY [OrderPosition], CASE WHEN [ID] = @LineID OR [PrevPlanningID] = @LineID THEN 0 ELSE 1 END, [ID]) AS [RN] " &
+                                 "  FROM [TMS_ManifestLine] WHERE [ManifestID] = @ManifestID) AS X ON X.[ID] = ML.[ID]"
+            Dim htParameters As New Hashtable From {{"@LineID", lManifestLineID}, {"@ManifestID", lManifestID}}
+            If typConnection.dbcConnector.IsInTransaction Then Return typConnection.dbcConnector.ExecTransaction(sSQL, htParameters)
+            Return typConnection.dbcConnector.ExecSQL(sSQL, htParameters)
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' Records a manifest's status change (old and new status) in the audit log.
+    ''' </summary>
+    Public Shared Function AdManifestStatusChangeToAuditLog(ByVal lManifestID As Long, ByVal sManifestNo As String, ByVal lNewStatusID As Long, ByVal lOldStatusID As Long,
+                                                            ByVal typConnection As IConnectionVars, ByVal bWithinTxn As Boolean) As Boolean
+        Try
+            If lNewStatusID = lOldStatusID Then Return True
+            Dim sOld As String = clsParamVar.GetValue(typConnection, "MANIFEST_STATUS", ReturnTypes.ID, lOldStatusID, ReturnTypes.Description, False, False)
+            Dim sNew As String = clsParamVar.GetValue(typConnection, "MANIFEST_STATUS", ReturnTypes.ID, lNewStatusID, ReturnTypes.Description, False, False)
+            Return clsAuditLog.AuditLog(ENumAuditLog_SourceName.Manifest, EnumAuditLog_Action.Change_Status, CStr(lManifestID),
+                                        $"Manifest No: {sManifestNo} status {sOld} -> {sNew}", typConnection, bWithinTxn)
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' Queues for repricing the consolidated-priced consignments of the manifest lines being taken
+    ''' off a manifest, since their consolidation changes.
+    ''' </summary>
+    Public Shared Function RepriceRemovedConsolidatedConsignments(ByVal lstManifestLineIDs As List(Of Int64), ByVal typConnection As IConnectionVars) As Boolean
+        If lstManifestLineIDs Is Nothing OrElse lstManifestLineIDs.Count = 0 Then Return True
+        Return QueueConsolidatedForReprice(" WHERE CN.[ID] IN (SELECT [ConsignmentID] FROM [TMS_ManifestLine] WHERE [ID] IN (" & String.Join(",", lstManifestLineIDs) & "))", typConnection)
+    End Function
+
+    ''' <summary>
+    ''' Queues for repricing the consolidated-priced consignments on the manifest.
+    ''' </summary>
+    Public Shared Function RePriceConsolidatedConsignments(ByVal lManifestID As Long, ByVal typConnection As IConnectionVars) As Boolean
+        Return QueueConsolidatedForReprice(" WHERE CN.[ID] IN (SELECT [ConsignmentID] FROM [TMS_ManifestLine] WHERE [ManifestID] = " & lManifestID & ")", typConnection)
+    End Function
+
+    Private Shared Function QueueConsolidatedForReprice(ByVal sWhere As String, ByVal typConnection As IConnectionVars) As Boolean
+        Try
+            Dim dtsConsignments As DataSet = typConnection.dbcConnector.GetDataSet("SELECT DISTINCT CN.[ID] FROM [TMS_Consignment] AS CN " & sWhere & " AND CN.[ConsolidatedPricingFlag] = 1")
+            Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsConsignments)
+                Case TrueFalseErrorType.Error
+                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                    Return False
+                Case TrueFalseErrorType.False
+                    For Each drwConsignment As DataRow In dtsConsignments.Tables(0).Rows
+                        If Not clsConsignment.QueueForReprice(CLng(drwConsignment("ID")), typConnection) Then Return False
+                    Next
+            End Select
+            Return True
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return False
+    End Function
+#End Region
+
+
+#Region "Adding consignments to a manifest"
+
+    ''' <summary>
+    ''' The batch that puts the planning records (lstTrackingID) on the manifest: one manifest line
+    ''' each, Ready, numbered on from iStartOrderPosition, remembering its planning record as
+    ''' PrevPlanningID; the planning records are then marked proposed out and Scheduled.
+    ''' sExtraWhere narrows the planning records further. The delivery run options take no part
+    ''' here.
+    ''' </summary>
+    Public Shared Function GetSQL_SetConsignmentToManifest(ByVal iStartOrderPosition As Integer, ByVal lstTrackingID As List(Of Int64), ByVal lManifestID As Long, ByVal lManifestFleetID As Long,
+                                                           ByVal eManifestType As e_ManifestType, ByVal typTrackingParams As clsTrackingParams, ByVal typConnection As IConnectionVars,
+                                                           Optional ByVal lLocalManifestCalculationMethodID As Long = 0, Optional ByVal bAddToDeliveryRuns As Boolean = False,
+                                                           Optional ByVal bPreventAddToNonSchedRuns As Boolean = False, Optional ByVal sExtraWhere As String = "",
+                                                           Optional ByVal lDestinationDepotID As Long = 0) As String
+        Dim sSQL As String = ""
+        Try
+            If lstTrackingID Is Nothing OrElse lstTrackingID.Count = 0 Then Return ""
+            Dim sIDs As String = String.Join(",", lstTrackingID)
+            sSQL = " INSERT INTO [TMS_ManifestLine] ([ManifestID], [ConsignmentID], [CNItemLineID], [LineStatusID], [OrderPosition], [LocalManifestCalculationMethodID]" &
+                   ", [ManifestType], [ManifestFleetID], [PrevPlanningID], [NextPlanningID], [LastMovementDate], [TransportPackageID], [DestinationDepotID]) " & vbNewLine
+            sSQL &= " SELECT " & lManifestID & ", P.[ConsignmentID], P.[CNItemLineID], " & typTrackingParams.ReadyStatusID &
+                    ", " & iStartOrderPosition & " + ROW_NUMBER() OVER (ORDER BY P.[ID]) - 1, " & lLocalManifestCalculationMethodID &
+                    ", " & CInt(eManifestType) & ", " & lManifestFleetID & ", P.[ID], 0, GetDate(), P.[TransportPackageID], " & lDestinationDepotID & vbNewLine
+            sSQL &= " FROM [TMS_ConsignmentPlanning] AS P WHERE P.[ID] IN (" & sIDs & ") " & sExtraWhere & vbNewLine
+            sSQL &= " UPDATE [TMS_ConsignmentPlanning] SET [OutProposedFlag] = 1, [StatusID] = " & typTrackingParams.ScheduledStatusID &
+                    ", [LastMovementDate] = GetDate() WHERE [ID] IN (" & sIDs & ") " & sExtraWhere.Replace("P.[", "[") & vbNewLine
+        Catch ex As Exception
+            sSQL = "EXEC LogCriticalError '" & System.Reflection.MethodBase.GetCurrentMethod.Name & "'"
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return sSQL
+    End Function
+
+    ''' <summary>
+    ''' Puts the planning record on the manifest and makes its new line active (in transit) at once.
+    ''' </summary>
+    Public Shared Function SetConsignmentToActiveManifest(ByVal iOrderPosition As Integer, ByVal lTrackingID As Long, ByVal lManifestID As Long, ByVal lManifestFleetID As Long,
+                                                          ByVal eManifestType As e_ManifestType, ByVal typTrackingParams As clsTrackingParams, ByVal typConnection As IConnectionVars,
+                                                          Optional ByVal bUseExternalTxn As Boolean = False, Optional ByVal lLocalManifestCalculationMethodID As Long = 0,
+                                                          Optional ByVal bAddToDeliveryRuns As Boolean = False, Optional ByVal bPreventAddToNonSchedRuns As Boolean = False,
+                                                          Optional ByVal lDestinationDepotID As Long = 0) As Boolean
+        Return SetConsignmentToActiveManifest(iOrderPosition, New List(Of Int64) From {lTrackingID}, lManifestID, lManifestFleetID, eManifestType, typTrackingParams, typConnection,
+                                              bUseExternalTxn, lLocalManifestCalculationMethodID, bAddToDeliveryRuns, bPreventAddToNonSchedRuns, lDestinationDepotID)
+    End Function
+
+    ''' <summary>
+    ''' Puts the planning records on the manifest and makes their new lines active (in transit) in
+    ''' the same batch. With bUseExternalTxn the batch runs in the caller's open transaction.
+    ''' </summary>
+    Public Shared Function SetConsignmentToActiveManifest(ByVal iOrderPosition As Integer, ByVal lstTrackingID As List(Of Int64), ByVal lManifestID As Long, ByVal lManifestFleetID As Long,
+                                                          ByVal eManifestType As e_ManifestType, ByVal typTrackingParams As clsTrackingParams, ByVal typConnection As IConnectionVars,
+                                                          Optional ByVal bUseExternalTxn As Boolean = False, Optional ByVal lLocalManifestCalculationMethodID As Long = 0,
+                                                          Optional ByVal bAddToDeliveryRuns As Boolean = False, Optional ByVal bPreventAddToNonSchedRuns As Boolean = False,
+                                                          Optional ByVal lDestinationDepotID As Long = 0) As Boolean
+        Dim bResult As Boolean = False
+        Try
+            If lstTrackingID Is Nothing OrElse lstTrackingID.Count = 0 Then Return False
+            Dim sSQL As String = GetSQL_SetConsignmentToManifest(iOrderPosition, lstTrackingID, lManifestID, lManifestFleetID, eManifestType, typTrackingParams, typConnection,
+                                                                 lLocalManifestCalculationMethodID, bAddToDeliveryRuns, bPreventAddToNonSchedRuns, "", lDestinationDepotID)
+            sSQL &= GetSQL_SetManifestLineToActive(Nothing, typTrackingParams, typConnection, 0, lstTrackingID, lManifestID)
+            If bUseExternalTxn Then
+                bResult = typConnection.dbcConnector.ExecTransaction(sSQL)
+            Else
+                bResult = clsCommonFunctions.CompleteTransaction(typConnection, sSQL)
+            End If
+            CheckOrderPosition(iOrderPosition, lstTrackingID(0), lManifestID, typConnection)
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return bResult
+    End Function
+
+    ''' <summary>
+    ''' The batch that makes the manifest lines picked by sWhere (over MTRK, the line) active: each
+    ''' line's previous planning record is closed (actually out, status Active), a proposed planning
+    ''' record is opened at the manifest's destination depot (or, with lOverrideFromDepotID, at that
+    ''' depot), and the line moves to Active with that record as NextPlanningID. bCreateProposedOnly
+    ''' opens the proposed records and leaves the previous ones and the lines as they are.
+    ''' </summary>
+    Public Shared Function GetSQL_MainManifestLinesToActive(ByVal sWhere As String, ByVal typTrackingParams As clsTrackingParams, ByVal typConnection As IConnectionVars,
+                                                            Optional ByVal lOverrideFromDepotID As Long = 0, Optional ByVal bCreateProposedOnly As Boolean = False) As String
+        Dim sSQL As String = ""
+        Try
+            Dim typSB As New Text.StringBuilder
+            Dim sDepot As String = If(lOverrideFromDepotID > 0, CStr(lOverrideFromDepotID), "MNFS.ToDepotID")
+            typSB.AppendLine(" DECLARE @NewID AS TABLE(ID Bigint) ")
+            typSB.AppendLine(" INSERT INTO [TMS_ConsignmentPlanning] ([ConsignmentID], [LocationReferenceTypeID], [LocationReferenceID], [StatusID], [LastMovementDate], [CNItemLineID]")
+            typSB.AppendLine(", [InActualFlag], [OutActualFlag], [InProposedFlag], [OutProposedFlag], [TransportPackageID]) ")
+            typSB.AppendLine(" OUTPUT INSERTED.ID INTO @NewID ")
+            typSB.AppendLine(" SELECT MTRK.[ConsignmentID], " & typTrackingParams.DepotLocationID & ", " & sDepot & ", " & typTrackingParams.ProposedStatusID & ", GetDate(), MTRK.[CNItemLineID]")
+            typSB.AppendLine(", 0, 0, 1, 0, MTRK.[TransportPackageID] ")
+            typSB.AppendLine(" FROM [TMS_ManifestLine] AS [MTRK] INNER JOIN [TMS_Manifest] AS [MNFS] ON MTRK.ManifestID = MNFS.ID ")
+            typSB.AppendLine(sWhere)
+            If Not bCreateProposedOnly Then
+                typSB.AppendLine(" UPDATE [PRV] SET PRV.[OutActualFlag] = 1, PRV.[OutProposedFlag] = 0, PRV.[LastMovementDate] = GetDate(), PRV.[StatusID] = " & typTrackingParams.ActiveStatusID)
+                typSB.AppendLine(" FROM [TMS_ConsignmentPlanning] AS [PRV] INNER JOIN [TMS_ManifestLine] AS [MTRK] ON PRV.ID = MTRK.PrevPlanningID ")
+                typSB.AppendLine(sWhere)
+                typSB.AppendLine(" UPDATE [MTRK] SET [NextPlanningID] = ConsPlanning.ID, [LineStatusID] = " & typTrackingParams.ActiveStatusID & ", [LastMovementDate] = GetDate() ")
+                typSB.AppendLine(" FROM @NewID AS NewLineID INNER JOIN [TMS_ConsignmentPlanning] AS ConsPlanning ON ConsPlanning.ID = NewLineID.ID ")
+                typSB.AppendLine(" INNER JOIN [TMS_ManifestLine] AS [MTRK] ON ConsPlanning.ConsignmentID = MTRK.ConsignmentID AND ConsPlanning.CNItemLineID = MTRK.CNItemLineID ")
+                typSB.AppendLine(sWhere)
+            End If
+            sSQL = typSB.ToString
+        Catch ex As Exception
+            sSQL = "EXEC LogCriticalError '" & System.Reflection.MethodBase.GetCurrentMethod.Name & "'"
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return sSQL
+    End Function
+#End Region
+
+
+#Region "Removing lines from a manifest"
+
+    ''' <summary>
+    ''' The batch that takes one manifest line (lTrackingID is the line's ID) off its manifest and
+    ''' reopens its previous planning record, whatever the line's status.
+    ''' </summary>
+    Public Shared Function GetSQL_RemoveTrackingFromManifest(ByVal lTrackingID As Int64, ByVal lManifestFleetID As Long, ByVal eManifestType As e_ManifestType,
+                                                             ByVal typTrackingParams As clsTrackingParams, ByVal lManifestID As Long, ByVal typConnection As IConnectionVars) As String
+        Return GetSQL_RemoveAnyStatusTrackingFromManifest(New List(Of Int64) From {lTrackingID}, lManifestFleetID, typTrackingParams, typConnection)
+    End Function
+
+    ''' <summary>
+    ''' As GetSQL_RemoveTrackingFromManifest, for a line that is already active: its next planning
+    ''' record goes as well.
+    ''' </summary>
+    Public Shared Function GetSQL_RemoveActiveTrackingFromManifest(ByVal lTrackingID As Int64, ByVal lManifestFleetID As Long, ByVal eManifestType As e_ManifestType,
+                                                                   ByVal typTrackingParams As clsTrackingParams, ByVal typConnection As IConnectionVars) As String
+        Return GetSQL_RemoveAnyStatusTrackingFromManifest(New List(Of Int64) From {lTrackingID}, lManifestFleetID, typTrackingParams, typConnection)
+    End Function
+
+    ''' <summary>
+    ''' Deletes the manifest depots that no line of their manifest goes to or comes from any more.
+    ''' </summary>
+    Public Shared Function GetSQL_RemoveUnusedManifestDepots(ByVal typConnection As IConnectionVars) As String
+        Return " DELETE MD FROM [TMS_ManifestDepot] AS MD WHERE NOT EXISTS (SELECT 1 FROM [TMS_ManifestLine] AS ML " &
+               " INNER JOIN [TMS_ConsignmentPlanning] AS P ON P.[ID] IN (ML.[PrevPlanningID], ML.[NextPlanningID]) " &
+               " WHERE ML.[ManifestID] = MD.[ManifestID] AND P.[LocationReferenceID] = MD.[DepotID]) " & vbNewLine
+    End Function
+
+    ''' <summary>
+    ''' The lines of the manifest for the barcode (an item line's barcode or an unsplit
+    ''' consignment's number), or for the transport package when one is given, with the columns
+    ''' GetOutstandingPackageManifestLines returns.
+    ''' </summary>
+    Private Shared Function GetManifestLinesForBarcode(ByVal lManifestID As Long, ByVal sBarcode As String, ByVal typConnection As IConnectionVars, ByVal lTransportPackageID As Long) As DataView
+        Return GetManifestLinesView(" WHERE ManifestLine.ManifestID = " & lManifestID & " AND " & BarcodeMatch(sBarcode, lTransportPackageID, typConnection), typConnection)
+    End Function
+
+    ''' <summary>
+    ''' The open (not completed, not undelivered) manifest lines of the barcode on any manifest.
+    ''' </summary>
+    Private Shared Function GetOutstandingManifestLines(ByVal sBarcode As String, ByVal typConnection As IConnectionVars) As DataView
+        Return GetManifestLinesView(" WHERE " & BarcodeMatch(sBarcode, 0, typConnection) &
+                                    " AND ManifestLine.LineStatusID NOT IN (" & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.Completed) &
+                                    ", " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.NotDelivered) & ")", typConnection)
+    End Function
+
+    Private Shared Function BarcodeMatch(ByVal sBarcode As String, ByVal lTransportPackageID As Long, ByVal typConnection As IConnectionVars) As String
+        If lTransportPackageID > 0 Then Return " ManifestLine.TransportPackageID = " & lTransportPackageID
+        Dim sBarcodeSQL As String = typConnection.dbcConnector.Str2SQL(If(sBarcode, ""))
+        Return " ((ManifestLine.CNItemLineID > 0 AND ManifestLine.CNItemLineID IN (SELECT ID FROM TMS_CNItemLine WHERE Barcode = " & sBarcodeSQL & "))" &
+               "  OR (ManifestLine.CNItemLineID = 0 AND ManifestLine.ConsignmentID IN (SELECT ID FROM TMS_Consignment WHERE Consignment_Number = " & sBarcodeSQL & ")))"
+    End Function
+
+    Private Shared Function GetManifestLinesView(ByVal sWhere As String, ByVal typConnection As IConnectionVars) As DataView
+        Try
+            Dim sSQL As String = "SELECT ManifestLine.PrevPlanningID AS CurrentPlanningID, ManifestLine.NextPlanningID, ManifestID, CNItemLineID, LineStatusID AS StatusID " &
+                                 ", ManifestLine.ID AS ManifestLineID, ManifestLine.ManifestType, TMS_Manifest.FromDepotID, TMS_Manifest.ToDepotID, ManifestLine.ConsignmentID, ManifestLine.TransportPackageID " &
+                                 " FROM TMS_ManifestLine AS ManifestLine LEFT JOIN TMS_Manifest ON TMS_Manifest.ID = ManifestLine.ManifestID " & sWhere & " ORDER BY ManifestLine.ID"
+            Dim dsData As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+            If typConnection.dbcConnector.DatasetIsEmpty(dsData) = TrueFalseErrorType.Error Then
+                typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
+                Return Nothing
+            End If
+            Return New DataView(dsData.Tables(0))
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return Nothing
+    End Function
+#End Region
+
+
 End Class

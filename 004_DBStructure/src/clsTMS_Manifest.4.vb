@@ -39,12 +39,12 @@ Partial Public Class clsTMS_Manifest
                   "     TMS_TransportPackageLine.[ConsignmentID] " & vbNewLine &
                   "   , TMS_TransportPackageLine.CNItemLineID " & vbNewLine &
                   "   , CASE WHEN ManifestLine.ManifestType = " & e_ManifestType.CollectionManifest & " THEN" & vbNewLine &
-                  "    " & clsParamVar.GetID(typConnection, e_SVTypeCodes.TRACKING_LOCATION, e_TrackingLocation.InHub) & vbNewLine &
+                  "    " & clsParamVar.GetID(typConnection, "TRACKING_LOCATION", e_TrackingLocation.InHub) & vbNewLine &
                   "   ELSE " &
                   "    CASE WHEN ManifestLine.ManifestType = " & e_ManifestType.DeliveryManifest & " THEN " & vbNewLine &
-                  "      " & clsParamVar.GetID(typConnection, e_SVTypeCodes.TRACKING_LOCATION, e_TrackingLocation.OutForDelivery) & vbNewLine &
+                  "      " & clsParamVar.GetID(typConnection, "TRACKING_LOCATION", e_TrackingLocation.OutForDelivery) & vbNewLine &
                   "    ELSE " & vbNewLine &
-                  "      " & clsParamVar.GetID(typConnection, e_SVTypeCodes.TRACKING_LOCATION, e_TrackingLocation.InHub) & vbNewLine &
+                  "      " & clsParamVar.GetID(typConnection, "TRACKING_LOCATION", e_TrackingLocation.InHub) & vbNewLine &
                   "    END " & vbNewLine &
                   "   END AS LocationReferenceTypeID " & vbNewLine &
                   "   , MNFS.ToDepotID AS LocationReferenceID " & vbNewLine &
@@ -60,7 +60,7 @@ Partial Public Class clsTMS_Manifest
                   " AND TMS_ConsignmentPlanning.CNItemLineID = Lines.CNItemLineID " &
                   " AND TMS_ConsignmentPlanning.TransportPackageID = Lines.TransportPackageID " &
                   " WHERE TMS_ConsignmentPlanning.InActualFlag = 0 " &
-                  " UPDATE TMS_ConsignmentPlanning SET InProposedFlag = 0, OutProposedFlag = 0, InActualFlag = 1, OutActualFlag = 0, StatusID = " & clsParamVar.GetID(typConnection, e_SVTypeCodes.TRACKING_STATUS, e_TrackingStatus.InTransit) &
+                  " UPDATE TMS_ConsignmentPlanning SET InProposedFlag = 0, OutProposedFlag = 0, InActualFlag = 1, OutActualFlag = 0, StatusID = " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.InTransit) &
                   " FROM TMS_ConsignmentPlanning" &
                   " INNER JOIN @NewID AS NewID ON NewID.ID = TMS_ConsignmentPlanning.ID " &
                   " INSERT INTO [TMS_ConsignmentPlanning] " & vbNewLine &
@@ -85,16 +85,16 @@ Partial Public Class clsTMS_Manifest
                   ", TMS_TransportPackageLine.[TransportPackageID] " & vbNewLine &
                   " , CASE " &
                   "  WHEN ManifestLine.ManifestType = " & e_ManifestType.CollectionManifest & " THEN" &
-                  "    " & clsParamVar.GetID(typConnection, e_SVTypeCodes.TRACKING_LOCATION, e_TrackingLocation.InHub) & vbNewLine &
+                  "    " & clsParamVar.GetID(typConnection, "TRACKING_LOCATION", e_TrackingLocation.InHub) & vbNewLine &
                                   "  ELSE " &
                   "    CASE WHEN ManifestLine.ManifestType = " & e_ManifestType.DeliveryManifest & " THEN " & vbNewLine &
-                  "      " & clsParamVar.GetID(typConnection, e_SVTypeCodes.TRACKING_LOCATION, e_TrackingLocation.OutForDelivery) & vbNewLine &
+                  "      " & clsParamVar.GetID(typConnection, "TRACKING_LOCATION", e_TrackingLocation.OutForDelivery) & vbNewLine &
                   "    ELSE " & vbNewLine &
-                  "      " & clsParamVar.GetID(typConnection, e_SVTypeCodes.TRACKING_LOCATION, e_TrackingLocation.InHub) & vbNewLine &
+                  "      " & clsParamVar.GetID(typConnection, "TRACKING_LOCATION", e_TrackingLocation.InHub) & vbNewLine &
                   "    END " & vbNewLine &
                   "  END AS LocationReferenceTypeID " & vbNewLine &
                   ", MNFS.ToDepotID AS LocationReferenceID " & vbNewLine &
-                  ", " & clsParamVar.GetID(typConnection, e_SVTypeCodes.TRACKING_STATUS, e_TrackingStatus.InTransit) & " AS StatusID " & vbNewLine &
+                  ", " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.InTransit) & " AS StatusID " & vbNewLine &
                   ", getdate() AS LastMovementDate" & vbNewLine &
                   ", TMS_TransportPackageLine.CNItemLineID " & vbNewLine &
                   ", 1 AS InActualFlag" & vbNewLine &
@@ -178,8 +178,8 @@ Partial Public Class clsTMS_Manifest
 
         Dim sbSQL As New Text.StringBuilder
         Try
-            Dim lNewTrackingStatusID As Long = clsParamVar.GetID(typConnection, e_SVTypeCodes.TRACKING_STATUS, eNewTrackingStatus) 'typically, for being delivered, it would be ATPOD
-            Dim lExpectedTrackingStatusID As Long = clsParamVar.GetID(typConnection, e_SVTypeCodes.TRACKING_STATUS, eExpectedTrackingStatusID) 'typically, for being delivered, it would be OutForDelivery
+            Dim lNewTrackingStatusID As Long = clsParamVar.GetID(typConnection, "TRACKING_STATUS", eNewTrackingStatus) 'typically, for being delivered, it would be ATPOD
+            Dim lExpectedTrackingStatusID As Long = clsParamVar.GetID(typConnection, "TRACKING_STATUS", eExpectedTrackingStatusID) 'typically, for being delivered, it would be OutForDelivery
             ' The IDs are Long but the SQL variables are INT, so a status ID above
             ' 2,147,483,647 makes the batch fail on conversion.
             sbSQL.AppendLine(" DECLARE @NewTrackingStatusID AS INT = " & lNewTrackingStatusID)
@@ -246,8 +246,8 @@ Partial Public Class clsTMS_Manifest
 
         Dim sbSQL As New Text.StringBuilder
         Try
-            Dim lNewTrackingStatusID As Long = clsParamVar.GetID(typConnection, e_SVTypeCodes.TRACKING_STATUS, eNewTrackingStatus) 'typically, for being delivered, it would be ATPOD
-            Dim lExpectedTrackingStatusID As Long = clsParamVar.GetID(typConnection, e_SVTypeCodes.TRACKING_STATUS, eExpectedTrackingStatusID) 'typically, for being delivered, it would be OutForDelivery
+            Dim lNewTrackingStatusID As Long = clsParamVar.GetID(typConnection, "TRACKING_STATUS", eNewTrackingStatus) 'typically, for being delivered, it would be ATPOD
+            Dim lExpectedTrackingStatusID As Long = clsParamVar.GetID(typConnection, "TRACKING_STATUS", eExpectedTrackingStatusID) 'typically, for being delivered, it would be OutForDelivery
             sbSQL.AppendLine(" DECLARE @NewTrackingStatusID AS INT = " & lNewTrackingStatusID)
             sbSQL.AppendLine(" DECLARE @ExpectedTrackingStatusID AS INT = " & lExpectedTrackingStatusID)
             sbSQL.AppendLine(" DECLARE @ManifestTypeEnum AS INT = " & eManifestType)
@@ -307,8 +307,8 @@ Partial Public Class clsTMS_Manifest
 
         Dim sbSQL As New Text.StringBuilder
         Try
-            Dim lNewTrackingStatusID As Long = clsParamVar.GetID(typConnection, e_SVTypeCodes.TRACKING_STATUS, eNewTrackingStatus) 'typically, for being delivered, it would be ATPOD
-            Dim lExpectedTrackingStatusID As Long = clsParamVar.GetID(typConnection, e_SVTypeCodes.TRACKING_STATUS, eExpectedTrackingStatusID) 'typically, for being delivered, it would be OutForDelivery
+            Dim lNewTrackingStatusID As Long = clsParamVar.GetID(typConnection, "TRACKING_STATUS", eNewTrackingStatus) 'typically, for being delivered, it would be ATPOD
+            Dim lExpectedTrackingStatusID As Long = clsParamVar.GetID(typConnection, "TRACKING_STATUS", eExpectedTrackingStatusID) 'typically, for being delivered, it would be OutForDelivery
             sbSQL.AppendLine(" DECLARE @NewTrackingStatusID AS INT = " & lNewTrackingStatusID)
             sbSQL.AppendLine(" DECLARE @ExpectedTrackingStatusID AS INT = " & lExpectedTrackingStatusID)
             sbSQL.AppendLine(" DECLARE @ManifestTypeEnum AS INT = " & eManifestType)
@@ -347,8 +347,8 @@ Partial Public Class clsTMS_Manifest
             Dim lRemovedTrakingStatusID As String = ""
             Dim sTempWhere As String = ""
 
-            lDeliveredTrakingStatusID = clsParamVar.GetID(typConnection, e_SVTypeCodes.TRACKING_STATUS, e_TrackingStatus.IN_HUB)
-            lRemovedTrakingStatusID = clsParamVar.GetID(typConnection, e_SVTypeCodes.TRACKING_STATUS, e_TrackingStatus.TRAILER_RECEIVED)
+            lDeliveredTrakingStatusID = clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.IN_HUB)
+            lRemovedTrakingStatusID = clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.TRAILER_RECEIVED)
 
             ' The same filter text is reused by the delete and both updates so that all three
             ' act on exactly the same manifest lines. Lines in the list that are not in one of
@@ -356,9 +356,9 @@ Partial Public Class clsTMS_Manifest
             sTempWhere = " WHERE " & vbNewLine
             sTempWhere &= " MTRK.ID IN (" & String.Join(",", lstManifestLineID) & ")" & vbNewLine
             sTempWhere &= " AND " & vbNewLine
-            sTempWhere &= " MTRK.LineStatusID IN (" & clsParamVar.GetID(typConnection, e_SVTypeCodes.TRACKING_STATUS, e_TrackingStatus.Delivered)
-            sTempWhere &= ", " & clsParamVar.GetID(typConnection, e_SVTypeCodes.TRACKING_STATUS, e_TrackingStatus.RemovedFromBreakBulkBins)
-            sTempWhere &= ", " & clsParamVar.GetID(typConnection, e_SVTypeCodes.TRACKING_STATUS, e_TrackingStatus.TrailerClosed) & ")"
+            sTempWhere &= " MTRK.LineStatusID IN (" & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.Delivered)
+            sTempWhere &= ", " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.RemovedFromBreakBulkBins)
+            sTempWhere &= ", " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.TrailerClosed) & ")"
 
             ' Removes the planning row linked through NextPlanningID. The manifest line's
             ' NextPlanningID value itself is not changed by this batch.

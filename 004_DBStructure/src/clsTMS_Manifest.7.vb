@@ -48,7 +48,7 @@ Partial Public Class clsTMS_Manifest
         If bUseExternalTxn Then
           bResult = typConnection.dbcConnector.ExecTransaction(sSQL)
         Else
-          bResult = CompleteTransaction(typConnection, sSQL)
+          bResult = clsCommonFunctions.CompleteTransaction(typConnection, sSQL)
         End If
 
         ' lstTrackingID must hold at least one ID; only the first is passed on. Order positions
@@ -139,7 +139,7 @@ Partial Public Class clsTMS_Manifest
         If bUseExternalTxn Then
           bResult = typConnection.dbcConnector.ExecTransaction(sSQL)
         Else
-          bResult = CompleteTransaction(typConnection, sSQL)
+          bResult = clsCommonFunctions.CompleteTransaction(typConnection, sSQL)
         End If
       End If
     Catch ex As Exception
@@ -330,7 +330,7 @@ Partial Public Class clsTMS_Manifest
       sSQL &= " WHERE " & vbNewLine
       sSQL &= "   [ID] = " & lManifestID & vbNewLine
 
-      bResult = CompleteTransaction(typConnection, sSQL)
+      bResult = clsCommonFunctions.CompleteTransaction(typConnection, sSQL)
 
     Catch ex As Exception
       typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex)
@@ -409,7 +409,7 @@ Partial Public Class clsTMS_Manifest
 
         ' The numbering itself is done by GenerateNumber under the "MANIFEST" key. An empty string
         ' is returned if anything throws.
-        sManifestNo = GenerateNumber(typConnection, "MANIFEST", sDepotCode, , True)
+        sManifestNo = clsCommonFunctions.GenerateNumber(typConnection, "MANIFEST", sDepotCode, , True)
       End With
     Catch ex As Exception
       typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex)

@@ -165,7 +165,7 @@ Public Class clsTransportCosting_LowestOfMany
             Dim boolCostCheapestCarrier As Boolean = True
             ' When CON_AUTOSELECT_SUBCONTRACTOR matches the clsYesNoVar value, the consignment
             ' keeps its chosen carrier and is not switched to the cheapest.
-            If Val(_typCostingClientPref.GetValue("CON_AUTOSELECT_SUBCONTRACTOR")) = clsYesNoVar.GetValue(_typConnection, 0, 6) Then
+            If Val(_typCostingClientPref.GetValue("CON_AUTOSELECT_SUBCONTRACTOR", LANTAVIA.Enums.EnumReturnValue.ID)) = clsYesNoVar.GetValue(_typConnection, 0, 6) Then
                 boolCostCheapestCarrier = False
             End If
 
@@ -410,7 +410,7 @@ Public Class clsTransportCosting_LowestOfMany
             Dim lPricingCodeID As Long = 0
             lPricingCodeID = _lPieceRatePricingCodeID
             'This client pref appropriately names itself
-            lPricingCodeID = Val(_typCostingClientPref.GetValue("CON_CHEAPEST_CARRIER_COST"))
+            lPricingCodeID = Val(_typCostingClientPref.GetValue("CON_CHEAPEST_CARRIER_COST", LANTAVIA.Enums.EnumReturnValue.ID))
             If lPricingCodeID <= 0 Then
                 Return LANTAVIA.Enums.TrueFalseErrorType.ErrorStatus
             End If

@@ -232,4 +232,65 @@ Public Class clsTransportMainCosting
 
 #End Region
 
+#Region "Calculate"
+
+    ''' <summary>
+    ''' Costs the Consignment (or, without one, the Manifest) under the resolved pricing code:
+    ''' cheapest of many searches every candidate carrier, a trip rate code prices the manifest's
+    ''' trip, and every other code costs through general freight. True when a cost was found;
+    ''' CarrierCost and OnforwardingCost then hold it.
+    ''' </summary>
+    Public Function Calculate() As Boolean
+        Try
+            Me._decCarrierCost = 0
+            Me._decOnforwardingCost = 0
+            Select Case _eMasterCostingInUse
+                Case enumInternalPricingCode.TransportDefaultCheapestOfMany
+                    If _typConsignment Is Nothing Then Return False
+                    Dim objLowest As New clsTransportCosting_LowestOfMany(_lMainPricingCodeID, _typConnection) With {.SaveCostsPerConsignment = _bSaveCosts}
+                    _lstCarrierMatches = New List(Of clsTransportCostingCommon.clsContractorCostDetail)
+                    If objLowest.FindMatchingCarriers(_typConsignment, _lstCarrierMatches) <> TrueFalseErrorType.True Then Return False
+                    Me._decCarrierCost = _typConsignment.ConsignmentCosts.TotalCost
+                    Return True
+                Case enumInternalPricingCode.ManifestTripRate, enumInternalPricingCode.Transport_Cost_SubcontractorTripRate
+                    If _typManifest Is Nothing Then Return False
+                    Dim objTripRate As New clsTransportCosting_TripRate(_lMainPricingCodeID, _typConnection)
+                    Return objTripRate.CalculateTripRate(_typManifest, Me._decCarrierCost) = TrueFalseErrorType.True
+                Case Else
+                    Dim objGeneral As New clsTransportCosting_GeneralFreight(_lMainPricingCodeID, _typConnection) With {.SaveCostsPerConsignment = _bSaveCosts}
+                    Return objGeneral.CalculateCarrierCost(_typConsignment, _typManifest, Me._decCarrierCost, Me._decOnforwardingCost) = TrueFalseErrorType.True
+            End Select
+        Catch ex As Exception
+            _typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' Costs the sales order's freight under the resolved pricing code (the cheapest of many, or
+    ''' general freight). bSaveCosts as SaveCostsPerConsignment. True when a cost was found.
+    ''' </summary>
+    Public Function Calculate(ByRef typSalesOrder As cls_SalesOrder, ByVal bSaveCosts As Boolean) As Boolean
+        Try
+            Me._bSaveCosts = bSaveCosts
+            Me._typSalesOrder = typSalesOrder
+            Me._decCarrierCost = 0
+            Me._decOnforwardingCost = 0
+            If _eMasterCostingInUse = enumInternalPricingCode.TransportDefaultCheapestOfMany Then
+                Dim objLowest As New clsTransportCosting_LowestOfMany(_lMainPricingCodeID, _typConnection) With {.SaveCostsPerConsignment = bSaveCosts}
+                _lstCarrierMatches = New List(Of clsTransportCostingCommon.clsContractorCostDetail)
+                If objLowest.FindMatchingCarriers(typSalesOrder, _lstCarrierMatches) <> TrueFalseErrorType.True Then Return False
+                Me._decCarrierCost = objLowest.CarrierCost
+                Return True
+            End If
+            Dim objGeneral As New clsTransportCosting_GeneralFreight(_lMainPricingCodeID, _typConnection) With {.SaveCostsPerConsignment = bSaveCosts}
+            Return objGeneral.CalculateCarrierCost(typSalesOrder, Me._decCarrierCost, Me._decOnforwardingCost) = TrueFalseErrorType.True
+        Catch ex As Exception
+            _typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return False
+    End Function
+#End Region
+
+
 End Class

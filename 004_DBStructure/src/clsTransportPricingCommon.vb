@@ -300,4 +300,170 @@ Partial Public Class clsTransportPricingCommon
         End Try
     End Sub
 
+#Region "Pricing helpers"
+
+    ''' <summary>
+    ''' The date prices are looked up at: the pickup date (the actual one once known) when the
+    ''' CONSIGNMENT preference PRICE_BY_PICKUP_DATE is Yes, otherwise the consignment date. Without a
+    ''' date, today.
+    ''' </summary>
+    Public Shared Function GetConsignmentPricingDate(ByVal typConsignment As LANTAVIA.Entities.cls_TMS_Consignment, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars) As Date
+        Dim dtmDate As Date = Date.MinValue
+        Try
+            If New clsDefaultValueVar(typConnection, "CONSIGNMENT").GetValue_DefaultValue("PRICE_BY_PICKUP_DATE") = clsYesNoVar.Yes(typConnection) Then
+                dtmDate = If(typConsignment.ActualPickupDate.Year > 1, typConsignment.ActualPickupDate, typConsignment.PickupDate)
+            Else
+                dtmDate = typConsignment.Consignment_Date
+            End If
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        If dtmDate.Year <= 1 Then dtmDate = Date.Today
+        Return dtmDate.Date
+    End Function
+
+    ''' <summary>
+    ''' The PRICING_ITEM whose UOM type (NumField1, a UOM_TYPE entry) has the given unit; 0 when none.
+    ''' </summary>
+    Public Shared Function GetPricingItemFromUOMType(ByVal eType As eUOMType, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars) As Long
+        Dim lUOMTypeID As Long = clsParamVar.GetID(typConnection, "UOM_TYPE", CInt(eType), ReturnTypes.NumField1, False)
+        If lUOMTypeID <= 0 Then Return 0
+        Return clsParamVar.GetID(typConnection, "PRICING_ITEM", CInt(lUOMTypeID), ReturnTypes.NumField1, False)
+    End Function
+
+    ''' <summary>
+    ''' The distinct commodities the consignment's lines are charged as.
+    ''' </summary>
+    Public Shared Function GetAllChargeableProducts(ByVal typConsignment As LANTAVIA.Entities.cls_TMS_Consignment, ByVal typCommodityVar As clsCommodityVariables, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars) As List(Of Long)
+        Dim lstCommodities As New List(Of Long)
+        Try
+            If typConsignment.ConsignmentLines Is Nothing Then Return lstCommodities
+            For Each typLine As cls_TMS_ConsignmentLine In typConsignment.ConsignmentLines
+                If typLine.CommodityID <= 0 Then Continue For
+                Dim lChargeableID As Long = clsCommodityFunction.GetChargeableCommodity(typLine.CommodityID, typLine._CommodityCode, typConnection, typCommodityVar).ChargeableCommodityID
+                If lChargeableID > 0 AndAlso Not lstCommodities.Contains(lChargeableID) Then lstCommodities.Add(lChargeableID)
+            Next
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return lstCommodities
+    End Function
+
+    ''' <summary>
+    ''' False, with the reason in the line's calculation notes, when the sender/receiver defaults
+    ''' make weight or cubic mandatory and the line has none.
+    ''' </summary>
+    Public Shared Function SenderReceiverDefaultsCheck(ByVal typSRDefaults As cls_SenderReceiverDefault, ByVal typLine As cls_TMS_ConsignmentLine, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars) As Boolean
+        Dim bOK As Boolean = True
+        If typSRDefaults Is Nothing Then Return True
+        If typSRDefaults.MandatoryWeightFlag = YesNoType.Yes AndAlso typLine.Metrics.Weight <= 0 Then
+            typLine.CalcDescription.AppendLine("* Weight is mandatory for this sender/receiver")
+            bOK = False
+        End If
+        If typSRDefaults.MandatoryCubicFlag = YesNoType.Yes AndAlso typLine.Metrics.Cubic <= 0 Then
+            typLine.CalcDescription.AppendLine("* Cubic is mandatory for this sender/receiver")
+            bOK = False
+        End If
+        Return bOK
+    End Function
+
+    ''' <summary>
+    ''' Adds to the line's calculation notes how its chargeable weight was reached: from the cubic
+    ''' at the conversion rate (bCubicCharged) or from the dead weight.
+    ''' </summary>
+    Public Shared Sub DescribeCubicConversion(ByVal bCubicCharged As Boolean, ByVal typLine As cls_TMS_ConsignmentLine, ByVal decCubicConversion As Decimal,
+                                              ByVal dCubic As Double, ByVal dChargeWeight As Double, ByVal sCubicUOM As String, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars)
+        Try
+            If bCubicCharged Then
+                typLine.CalcDescription.AppendLine($"Cubic {FormQty(CDec(dCubic))} m3 x {FormQty(decCubicConversion)} = {FormQty(CDec(dChargeWeight))} {sCubicUOM} charged by cubic weight")
+            Else
+                typLine.CalcDescription.AppendLine($"Dead weight {FormQty(CDec(dChargeWeight))} {sCubicUOM} charged (cubic {FormQty(CDec(dCubic))} m3 x {FormQty(decCubicConversion)} is less)")
+            End If
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The price of decQty units that follow the decStartQty units already priced, each unit at the
+    ''' rate of the quantity break it falls in, plus the fixed value of each break reached. sInfo
+    ''' gets one "qty @ rate" part per break used.
+    ''' </summary>
+    Public Shared Function GetCumulativePrice(ByVal arrQtyBreaks() As cls_PricingQuantityBreak, ByVal decStartQty As Decimal, ByVal decQty As Decimal, ByRef sInfo As String) As Decimal
+        Dim decTotal As Decimal = 0
+        Dim lstInfo As New List(Of String)
+        If arrQtyBreaks Is Nothing Then Return 0
+        Dim decEnd As Decimal = decStartQty + decQty
+        For Each typBreak As cls_PricingQuantityBreak In arrQtyBreaks.OrderBy(Function(x) x.QtyFrom)
+            Dim decFrom As Decimal = Math.Max(typBreak.QtyFrom, decStartQty)
+            Dim decTo As Decimal = If(typBreak.QtyTo > 0, Math.Min(typBreak.QtyTo, decEnd), decEnd)
+            If decTo <= decFrom Then Continue For
+            Dim decUnits As Decimal = decTo - decFrom
+            decTotal += decUnits * typBreak.ValuePerUnit + typBreak.FixedValue
+            lstInfo.Add($"{FormQty(decUnits)} @ {FormCurrency(typBreak.ValuePerUnit)}" & If(typBreak.FixedValue <> 0, $" + {FormCurrency(typBreak.FixedValue)}", ""))
+        Next
+        sInfo = String.Join(", ", lstInfo)
+        Return decTotal
+    End Function
+
+    Public Shared Function GetCumulativePrice(ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars, ByVal arrQtyBreaks() As cls_PricingQuantityBreak, ByVal decStartQty As Decimal, ByVal decQty As Decimal, ByRef sInfo As String) As Decimal
+        Try
+            Return GetCumulativePrice(arrQtyBreaks, decStartQty, decQty, sInfo)
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return 0
+    End Function
+
+    ''' <summary>
+    ''' The index of the consignment's extra charge line for the charge (or, with a charge ID below 1,
+    ''' the line whose charge code is sChargeCode); -1 when none.
+    ''' </summary>
+    Public Shared Function GetExtraChargeRowIndex(ByVal arrLines() As cls_TMS_ConsignmentExtraCharges, ByVal lChargeID As Long, ByVal sChargeCode As String, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars) As Integer
+        If arrLines Is Nothing Then Return -1
+        For i As Integer = 0 To arrLines.Length - 1
+            If lChargeID > 0 Then
+                If arrLines(i).ChargeID = lChargeID Then Return i
+            ElseIf arrLines(i)._ChargeCode <> "" AndAlso arrLines(i)._ChargeCode = sChargeCode Then
+                Return i
+            End If
+        Next
+        Return -1
+    End Function
+
+    ''' <summary>
+    ''' Makes sure the consignment has a line for the extra charge linked to the pricing code, with
+    ''' decQuantity (an overridden line, or any existing line with bKeepQuantity, keeps its own).
+    ''' intExtraCharge gets the line's index. False when no active extra charge is linked to the code.
+    ''' </summary>
+    Public Shared Function EnsureExtraChargeAdded(ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars, ByRef typConsignment As LANTAVIA.Entities.cls_TMS_Consignment,
+                                                  ByVal prcCode As clsNewPricingCodeVariables, ByVal typSearch As cls_PricingSearch, ByVal decQuantity As Decimal,
+                                                  ByRef intExtraCharge As Integer, ByVal bKeepQuantity As Boolean) As Boolean
+        intExtraCharge = -1
+        Try
+            Dim typCharge As cls_ExtraCharge = clsTransportPricing_ExtraCharges_Cache.GetCharge("PricingCodePID = " & prcCode.prmPricingCode.ID & " AND Active = 1", typConnection)
+            If typCharge Is Nothing OrElse typCharge.ID <= 0 Then Return False
+            If typConsignment.ExtraChargeLines Is Nothing Then typConsignment.ExtraChargeLines = New cls_TMS_ConsignmentExtraCharges() {}
+            intExtraCharge = GetExtraChargeRowIndex(typConsignment.ExtraChargeLines, typCharge.ID, typCharge.Code, typConnection)
+            If intExtraCharge < 0 Then
+                Dim typLine As New cls_TMS_ConsignmentExtraCharges With {.ConsignmentID = typConsignment.ID, .ChargeID = typCharge.ID, .Description = typCharge.Description,
+                                                                         .Quantity = decQuantity, .GLAccountID = typCharge.GLAccountID, .AutoPopulated = YesNoType.Yes,
+                                                                         ._ChargeCode = typCharge.Code, ._ApplyFuelLevy = typCharge.ApplyFuelLevy, ._UseCostCentreFlag = typCharge.UseCostCentreFlag}
+                Dim arrLines() As cls_TMS_ConsignmentExtraCharges = typConsignment.ExtraChargeLines
+                intExtraCharge = arrLines.Length
+                ReDim Preserve arrLines(intExtraCharge)
+                arrLines(intExtraCharge) = typLine
+                typConsignment.ExtraChargeLines = arrLines
+            ElseIf Not bKeepQuantity AndAlso typConsignment.ExtraChargeLines(intExtraCharge).Override <> YesNoType.Yes Then
+                typConsignment.ExtraChargeLines(intExtraCharge).Quantity = decQuantity
+            End If
+            Return True
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return False
+    End Function
+#End Region
+
+
 End Class

@@ -543,4 +543,39 @@ Partial Public Class clsTransportPricing_GeneralFreight
 
 	End Sub
 
+	''' <summary>
+	''' Yes when every line of the consignment priced OK.
+	''' </summary>
+	Private Function AllConsignmentLinesPricedOK(ByVal typConsignment As cls_TMS_Consignment) As YesNoType
+		If typConsignment.ConsignmentLines Is Nothing Then Return YesNoType.Yes
+		Return If(typConsignment.ConsignmentLines.All(Function(x) x.PricedOK = YesNoType.Yes), YesNoType.Yes, YesNoType.No)
+	End Function
+
+	''' <summary>
+	''' Marks the lines being charged as not priced, with no charge, after the main pricing code's
+	''' weight search failed; the reason goes to sErrorMessage and each line's calculation notes.
+	''' </summary>
+	Private Sub SetConsignmentLinesFailedWeightPricing(ByRef typConsignment As cls_TMS_Consignment, ByVal typWeightSrch As cls_PricingSearch,
+													   ByRef typLineChargeDetail As cls_TMSPricingLineChargeDetail, ByRef sErrorMessage As String,
+													   ByVal dicChargeLines As Dictionary(Of Integer, cls_TMS_ConsignmentLine), ByVal typMainPricingCode As clsNewPricingCodeVariables)
+		Try
+			sErrorMessage = typMainPricingCode.ExplainSearchFailure(typConsignment, typWeightSrch)
+			For Each typLine As cls_TMS_ConsignmentLine In dicChargeLines.Values
+				typLine.PricedOK = YesNoType.No
+				typLine.ChargeRate = 0
+				typLine.ChargeFixedAmt = 0
+				typLine.LineTotal = 0
+				typLine.CalcDescription.AppendLine("* " & sErrorMessage)
+			Next
+			typConsignment.PricedOK = YesNoType.No
+		Catch ex As Exception
+			_typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+		End Try
+	End Sub
+
+	Private Function GetCumulativePrice(ByVal arrQtyBreaks() As cls_PricingQuantityBreak, ByVal decStartQty As Decimal, ByVal decQty As Decimal, ByRef sInfo As String) As Decimal
+		Return clsTransportPricingCommon.GetCumulativePrice(_typConnection, arrQtyBreaks, decStartQty, decQty, sInfo)
+	End Function
+
+
 End Class 

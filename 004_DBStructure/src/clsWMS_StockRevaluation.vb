@@ -264,7 +264,7 @@ Public Class clsWMS_StockRevaluation
 
             sql += " FROM [WMS_StockRevaluation] "
             If bIncludeNeedsDistribution Then
-                sql += " LEFT JOIN WMS_StockDistribution ON WMS_StockDistribution.DocumentType = " & CInt(WMSDocumentType.StockRevaluation)
+                sql += " LEFT JOIN WMS_StockDistribution ON WMS_StockDistribution.DocumentType = " & CInt(eStockDistributionType.StockRevaluation)
                 sql += " AND WMS_StockDistribution.DocumentID = WMS_StockRevaluation.ID "
             End If
             ' The condition is appended as given after FROM and the join. With the join,

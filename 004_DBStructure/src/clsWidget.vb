@@ -392,19 +392,19 @@ Public Class clsWidget
                 ' condition after it.
                 Select Case eSearch
                     Case eSearchField.Code
-                        sSQL &= " Code = " & chlHandler.DatabaseObject.Str2SQL(sCode)
+                        sSQL &= " Code = " & DirectCast(chlHandler.DatabaseObject, IDatabaseInterface).Str2SQL(sCode)
 
                     Case eSearchField.Description
-                        sSQL &= " Description = " & chlHandler.DatabaseObject.Str2SQL(sDescription)
+                        sSQL &= " Description = " & DirectCast(chlHandler.DatabaseObject, IDatabaseInterface).Str2SQL(sDescription)
 
                 End Select
             End If
 
-            dtsDataset = chlHandler.DatabaseObject.GetDataSet(sSQL)
+            dtsDataset = DirectCast(chlHandler.DatabaseObject, IDatabaseInterface).GetDataSet(sSQL)
 
-            Select Case chlHandler.DatabaseObject.DatasetIsEmpty(dtsDataset)
+            Select Case DirectCast(chlHandler.DatabaseObject, IDatabaseInterface).DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType.Error
-                    chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, chlHandler.DatabaseObject.GetErrorException, MsgBoxStyle.Critical)
+                    chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, DirectCast(chlHandler.DatabaseObject, IDatabaseInterface).GetErrorException, MsgBoxStyle.Critical)
                     Return False
 
                 Case TrueFalseErrorType.True

@@ -107,7 +107,7 @@ Public Class cls_MELNEREX_Form
         Try
             Select Case Me._eDataSourceType
                 Case enumMELNEREXInputDataSourceType.MELNEREX_BUILDER_QUERY
-                    sSQL = Me._MELNEREXBuilder.GenerateSQL(False, bIncludeOrderBy, CInt(lTopRows), bIncludeNaturalDisplayOrder, False, False)
+                    sSQL = Me._MELNEREXBuilder.SQLString(False, bIncludeOrderBy, CInt(lTopRows), bIncludeNaturalDisplayOrder, False, False)
 
                 Case enumMELNEREXInputDataSourceType.MELNEREX_REPORT_QUERY
                     sSQL = Me._MELNEREXReport.GenerateSelect(bIncludeNaturalDisplayOrder, lTopRows, False, False)

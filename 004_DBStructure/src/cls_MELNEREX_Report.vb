@@ -326,7 +326,7 @@ Public Class cls_MELNEREX_Report
         Try
             ' CInt throws for a row count above Int32.MaxValue. The handler then reports it
             ' and an empty select is returned.
-            sSelect = Me._MELNEREXBuilder.Item(bIncludeWhere, False, CInt(lTopRows), bIncludeNaturalDisplayOrder, False, bSelectTotals)
+            sSelect = Me._MELNEREXBuilder.SQLString(bIncludeWhere, False, CInt(lTopRows), bIncludeNaturalDisplayOrder, False, bSelectTotals)
             Return sSelect
         Catch ex As Exception
             _typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)

@@ -10,6 +10,7 @@ namespace LANTAVIA.Entities
         public long ID { get; set; }
         public double Amount { get; set; }
         public long CurrencyID { get; set; }
+        public long _CurrencyID { get; set; }
         public string Description { get; set; } = "";
         public double ForeignAmount { get; set; }
         public long GL_AccountID { get; set; }

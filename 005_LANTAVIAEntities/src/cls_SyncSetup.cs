@@ -9,6 +9,7 @@ namespace LANTAVIA.Entities
     /// </summary>
     public class cls_SyncSetup
     {
-        public List<cls_StockReOrderWarehouse> Warehouses { get; set; } = new List<cls_StockReOrderWarehouse>();
+        /// <summary>The warehouses to seed, as rows of the WMS_Warehouse columns (clsWarehouse.InsertWarehouseWithGUID).</summary>
+        public System.Data.DataSet Warehouses { get; set; } = new System.Data.DataSet();
     }
 }

@@ -11,9 +11,9 @@ namespace LANTAVIA.Entities
     {
         public long ID { get; set; }
         public long WarehouseID { get; set; }
-        public List<cls_ProductAllergen> Allergens { get; set; } = new List<cls_ProductAllergen>();
+        public List<cls_WMS_BinLocationAllergen> Allergens { get; set; } = new List<cls_WMS_BinLocationAllergen>();
         public List<cls_WMS_BinLocationDGClass> DGClasses { get; set; } = new List<cls_WMS_BinLocationDGClass>();
-        public List<cls_ProductPoisonSchedule> PoisonSchedules { get; set; } = new List<cls_ProductPoisonSchedule>();
+        public List<cls_WMS_BinLocationPoison> PoisonSchedules { get; set; } = new List<cls_WMS_BinLocationPoison>();
         public string Code { get; set; } = "";
         public string Description { get; set; } = "";
         public long BinClassID { get; set; }

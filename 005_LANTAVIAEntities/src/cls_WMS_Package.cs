@@ -10,7 +10,7 @@ namespace LANTAVIA.Entities
     public class cls_WMS_Package
     {
         public long ID { get; set; }
-        public List<cls_SalesOrderPackage> PackageLines { get; set; } = new List<cls_SalesOrderPackage>();
+        public List<cls_WMS_PackageLine> PackageLines { get; set; } = new List<cls_WMS_PackageLine>();
         public long BinLocationID { get; set; }
         public long PackageNumberID { get; set; }
         public string PalletNo { get; set; } = "";

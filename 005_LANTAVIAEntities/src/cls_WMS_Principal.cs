@@ -13,6 +13,8 @@ namespace LANTAVIA.Entities
         public cls_Debtor Customer { get; set; } = new cls_Debtor();
         public long CustomerID { get; set; }
         public YesNoType AllowPickSlipWithoutStock { get; set; }
+        public long DespatchLabelMELNEREXFormID { get; set; }
+        public int CycleCountLength { get; set; }
         public List<cls_WMS_PrincipalProdFieldDefault> ProductDefaultValues { get; set; } = new List<cls_WMS_PrincipalProdFieldDefault>();
     }
 }

@@ -11,5 +11,6 @@ public enum BinLocationType
     CrossDock = 6,
     DropShip = 7,
     // Members the callers use that the list above did not hold.
-    WIP = 8, enmWIP_Location = 9, Inventory_Adjustments = 10, Outstanding = 11
+    WIP = 8, enmWIP_Location = 9, Inventory_Adjustments = 10, Outstanding = 11,
+    PickingArea = 12, PutawayArea = 13, LOADING_BAY = 14
 }

@@ -6,4 +6,6 @@ public enum BinStorageType
     Undefined = 0,
     Racking = 1,
     BlockStacked = 2,
+    // Members the callers use that the list above did not hold.
+    Pallet = 3,
 }

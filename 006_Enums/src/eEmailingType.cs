@@ -12,5 +12,5 @@ public enum eEmailingType
     DefaultEmailingType = 7,
     SMSFailureEmail = 8,
     // Members the callers use that the list above did not hold.
-    Outsource = 9
+    Outsource = 9, SMS = 10
 }

@@ -21,5 +21,5 @@ public enum eInvoiceRunType
     ConsignmentInvoice = Consignment,
     // Members the callers use that the list above did not hold.
     InterimTMSPreInvoice = 13, UNKNOWN = 0, WMS_Deliveries = 14, EPOD = 15, Meridian = 16,
-    Standard_invoice = 17, SalesOrder_Confirmation = 18, BoxClientWMS = 19
+    Standard_invoice = 17, SalesOrder_Confirmation = 18, BoxClientWMS = 19, Accrual = 20
 }

@@ -24,5 +24,5 @@ public enum eSalesOrdPhysicalStatus
     NOT_APPROVED = 15, Picking = 16, CreditHold = 17, Ready = 18, Unknown = 0,
     PARTIAL_DESPATCH = 19, SELLER_REQUEST_STOCK = 20, AWAITING_STOCK = 21, SHIP_OK = 22,
     NEW_ORDER = 23,
-    Invoiced = 24, Authorised = 25, Purchasing = 26
+    Invoiced = 24, Authorised = 25, Purchasing = 26, DispatchAdviceReceived = 27
 }

@@ -12,5 +12,7 @@ public enum eStockDistributionType
 	StockMovementFrom		= 7,
 	StockMovementTo			= 8,
 	StockRevaluation		= 9,
-    PurchaseOrderInvoiced   = 10
+    PurchaseOrderInvoiced   = 10,
+    // Members the callers use that the list above did not hold.
+    PurchaseCreditNote      = 11
 }

@@ -27,5 +27,5 @@ public enum e_ManifestQueueAction
     AddConsToManifest = 18, ScannedIntoWarehouse = 19, AcceptConsAfterTransfer = 20,
     DeliveredToConsignee = 21, ReturnToSender = 22, DeconstructForTransit = 23,
     AddTransportPackageToManifest = 24, ScanIntoDepotComplete = 25, IntransitToDestination = 26,
-    ScanOn = 27
+    ScanOn = 27, ForceClosure = 28, Removal = 29
 }

@@ -19,6 +19,16 @@ Public Class PrintingOptions
         Public Property EmailTemplateName As String = ""
         Public Property DocumentName As String = ""
         Public Property ReplyTo As String = ""
+        ''' <summary>The mail server that sends the document, and the sender's details on it.</summary>
+        Public Property SMTPServer As String = ""
+        Public Property Port As Integer
+        Public Property EnableSSL As Boolean
+        Public Property Credentials As System.Net.NetworkCredential
+        Public Property From As String = ""
+        ''' <summary>The e-mail address of the user who sends the document.</summary>
+        Public Property UserEmail As String = ""
+        ''' <summary>In testing mode every mail goes to this address instead of its receivers ("" otherwise).</summary>
+        Public Property TestOnlyEmail As String = ""
     End Class
 
     Public Class ExportSettings

@@ -79,8 +79,7 @@ Namespace DevExpress.XtraGrid
         Public Sub New()
             Grid.Owner = Me
             Grid.Dock = DockStyle.Fill
-            Grid.BorderStyle = BorderStyle.None
-            BorderStyle = BorderStyle.FixedSingle
+            Grid.BorderStyle = BorderStyle.FixedSingle
             Grid.AutoGenerateColumns = False
             Grid.AllowUserToAddRows = False
             Grid.AllowUserToDeleteRows = False
@@ -482,6 +481,8 @@ Namespace DevExpress.XtraGrid.Columns
         Public Property TabStop As Boolean = True
         Public Property AllowIncrementalSearch As Boolean = True
         Public Property AllowMerge As DefaultBoolean
+        ''' <summary>False keeps the column out of exported output.</summary>
+        Public Property Printable As Boolean = True
     End Class
 
     Public Class OptionsColumnFilter

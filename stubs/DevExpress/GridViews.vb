@@ -1186,7 +1186,7 @@ Namespace DevExpress.XtraGrid.Views.Base
 
         ''' <summary>Writes the rows shown as comma-separated text.</summary>
         Public Sub ExportToCsv(ByVal sFilePath As String)
-            Dim cols = VisibleColumns
+            Dim cols = VisibleColumns.Where(Function(c) c.OptionsColumn.Printable).ToList()
             Using sw As New IO.StreamWriter(sFilePath, False, Text.Encoding.UTF8)
                 sw.WriteLine(String.Join(",", cols.Select(Function(c) Quote(c.GetCaption))))
                 For i = 0 To RowCount - 1
@@ -1204,7 +1204,7 @@ Namespace DevExpress.XtraGrid.Views.Base
 
         ''' <summary>Writes the rows shown as an HTML table.</summary>
         Public Sub ExportToHtml(ByVal stream As IO.Stream)
-            Dim cols = VisibleColumns
+            Dim cols = VisibleColumns.Where(Function(c) c.OptionsColumn.Printable).ToList()
             Dim sw As New IO.StreamWriter(stream, New Text.UTF8Encoding(False), 4096, True)
             sw.WriteLine("<html><body><table border=""1"">")
             sw.WriteLine("<tr>" & String.Concat(cols.Select(Function(c) "<th>" & Net.WebUtility.HtmlEncode(c.GetCaption) & "</th>")) & "</tr>")
@@ -1223,7 +1223,7 @@ Namespace DevExpress.XtraGrid.Views.Base
 
         ''' <summary>Writes the rows shown as an RTF table.</summary>
         Public Sub ExportToRtf(ByVal stream As IO.Stream)
-            Dim cols = VisibleColumns
+            Dim cols = VisibleColumns.Where(Function(c) c.OptionsColumn.Printable).ToList()
             Dim sb As New Text.StringBuilder("{\rtf1\ansi ")
             Dim rowText = Function(cells As IEnumerable(Of String)) As String
                               Dim sRow As New Text.StringBuilder("\trowd")
@@ -1275,7 +1275,7 @@ Namespace DevExpress.XtraGrid.Views.Base
         ''' <summary>Writes the rows shown with the options' separator, as text, to a stream.</summary>
         Public Sub ExportToCsv(ByVal stream As IO.Stream, ByVal options As DevExpress.XtraPrinting.TextExportOptions)
             Dim opt = If(options, New DevExpress.XtraPrinting.CsvExportOptions)
-            Dim cols = VisibleColumns
+            Dim cols = VisibleColumns.Where(Function(c) c.OptionsColumn.Printable).ToList()
             Dim q = Function(s As String) As String
                         s = If(s, "")
                         If opt.QuoteStringsWithSeparators AndAlso (s.Contains(opt.Separator) OrElse s.Contains("""")) Then Return """" & s.Replace("""", """""") & """"

@@ -709,3 +709,21 @@ Namespace DevExpress.XtraReports.Parameters
     End Class
 
 End Namespace
+
+Namespace DevExpress.XtraReports.Security
+
+    Public Enum ExecutionMode
+        Unrestricted = 0
+        Deny = 1
+    End Enum
+
+    ''' <summary>Whether report scripts may run; the stand-in runs no report scripts, it holds the setting.</summary>
+    Public Class ScriptPermissionManager
+        Public Sub New(ByVal eMode As ExecutionMode)
+            Mode = eMode
+        End Sub
+        Public ReadOnly Property Mode As ExecutionMode
+        Public Shared Property GlobalInstance As ScriptPermissionManager
+    End Class
+
+End Namespace

@@ -111,9 +111,16 @@ Namespace DevExpress.XtraTab
 
         Protected Overrides Sub OnSelectedIndexChanged(e As EventArgs)
             MyBase.OnSelectedIndexChanged(e)
+            SyncSelection()
+        End Sub
+
+        ''' <summary>Raises SelectedPageChanged when the selected page is not the one last reported.</summary>
+        Friend Sub SyncSelection()
             Dim cur = SelectedTabPage
-            RaiseEvent SelectedPageChanged(Me, New TabPageChangedEventArgs(_prev, cur))
+            If cur Is _prev Then Exit Sub
+            Dim prev = _prev
             _prev = cur
+            RaiseEvent SelectedPageChanged(Me, New TabPageChangedEventArgs(prev, cur))
         End Sub
 
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
@@ -173,6 +180,7 @@ Namespace DevExpress.XtraTab
                     _owner.TabPages.Insert(Math.Min(_index, _owner.TabPages.Count), Me)
                 End If
                 _pageVisible = value
+                If TypeOf _owner Is XtraTabControl Then CType(_owner, XtraTabControl).SyncSelection()
             End Set
         End Property
 

@@ -1574,8 +1574,13 @@ namespace LANTAVIA.Enums
         HiddenFields = 1048576, NoSort = 2097152, TableNames = 4194304, StandardFieldTotal = 8388608,
         StandardFieldUnitPrice = 16777216, StandardFieldRetailFrom = 33554432,
         StandardFieldRetailTo = 67108864, StandardFieldMultiplier = 134217728,
-        StandardFieldMinimumValue = 268435456, egcPricing = 536870912, egcProductGroup = 1073741824,
-        egcRetiredRows = 2147483648, PreviewUnitValue = 4294967296, PreviewMinValue = 8589934592
+        StandardFieldMinimumValue = 268435456, egcProductGroup = 1073741824,
+        PreviewUnitValue = 4294967296, PreviewMinValue = 8589934592,
+        // The pricing listing's grid: header codes and names with the prices, plus the
+        // eGridObjectType sections VariableElement, MinMaxValue and IncludeQtyFrom (bits 2^34..2^36)
+        // that GetGridColumnInfo builds its columns from; retired rows are the inactive ones.
+        egcPricing = General_Price | TableCodes | TableNames | 0x0000001C00000000,
+        egcRetiredRows = IncludeInactive
     }
 
     /// <summary>

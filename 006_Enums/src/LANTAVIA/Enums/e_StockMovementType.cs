@@ -7,6 +7,8 @@ namespace LANTAVIA.Enums
     {
         MOVEMENT = 1,
         TRANSFER = 2,
-        KIT_ASSEMBLY = 3
+        KIT_ASSEMBLY = 3,
+        // Members the callers use that the list above did not hold.
+        Replenishment = 4
     }
 }

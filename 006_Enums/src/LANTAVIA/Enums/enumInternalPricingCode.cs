@@ -214,5 +214,6 @@ public enum enumInternalPricingCode
     FlatFee = 4578, TimeSlotPickup = 4579, TimeSlotDelivery = 4580, ResidentialDelivery = 4581,
     AdditionalLabour = 4582, Storage = 4583, Handling = 4584, OnforwardingCharge = 4585,
     OnforwardingInfo = 4586, OnforwardingByQty = 4587, NoCharge = 4588,
-    HomeDeliveryPercentage = 4589, Recharge = 4590
+    HomeDeliveryPercentage = 4589, Recharge = 4590, TubsCvrs_RM = 4591,
+    PRCADDONPRICINGCODE = 4592
 }

@@ -1,0 +1,44 @@
+Imports LANTAVIA.Interfaces
+Imports LANTAVIA.Entities
+Imports LANTAVIA.Enums
+Imports System.Reflection
+
+''' <summary>
+''' GL (financial) years ([FMS_GL_Year]: ID, StartDate, EndDate, YearStatusID (a GL_PERIOD_STATUS
+''' parameter)).
+''' </summary>
+Public Class clsGL_Year
+
+    ''' <summary>
+    ''' The year with that ID (an empty one when not found).
+    ''' </summary>
+    Public Shared Function GetFMS_GL_Year(ByVal lYearID As Long, ByVal typConnection As IConnectionVars) As cls_FMS_GL_Year
+        Dim typYear As New cls_FMS_GL_Year
+        Try
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT * FROM [FMS_GL_Year] WHERE [ID] = " & lYearID)
+            Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
+                Case TrueFalseErrorType.Error
+                    typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                Case TrueFalseErrorType.False
+                    Dim dtrRow As DataRow = dtsDataset.Tables(0).Rows(0)
+                    ' Every [FMS_GL_Year] column that the entity holds under the same name.
+                    For Each dtcColumn As DataColumn In dtrRow.Table.Columns
+                        Dim prpField As PropertyInfo = GetType(cls_FMS_GL_Year).GetProperty(dtcColumn.ColumnName)
+                        If prpField Is Nothing OrElse IsDBNull(dtrRow(dtcColumn)) Then Continue For
+                        prpField.SetValue(typYear, Convert.ChangeType(dtrRow(dtcColumn), prpField.PropertyType, Globalization.CultureInfo.InvariantCulture))
+                    Next
+            End Select
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return typYear
+    End Function
+
+    ''' <summary>
+    ''' Sets a year's status (a GL_PERIOD_STATUS parameter ID).
+    ''' </summary>
+    Public Shared Function GetSQL_Update_YearStatus(ByVal lYearID As Long, ByVal lStatusID As Long, ByVal typConnection As IConnectionVars) As String
+        Return " UPDATE [FMS_GL_Year] SET [YearStatusID] = " & lStatusID & " WHERE [ID] = " & lYearID & " " & vbNewLine
+    End Function
+
+End Class

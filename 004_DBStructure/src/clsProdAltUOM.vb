@@ -1,0 +1,196 @@
+Imports LANTAVIA.Entities
+Imports LANTAVIA.Enums
+Imports LANTAVIA.Interfaces
+
+''' <summary>
+''' The alternate units of measure of the products ([ProdAltUOM]): for each product and unit
+''' (a UNIT_OF_MEASURE parameter, UOMID) its conversion to the product's base quantity, its
+''' dimensions, weights, price and barcodes. A product's stock-on-hand unit is the row whose
+''' UOMID is the product's SOH_UOMID.
+''' </summary>
+Public Class clsProdAltUOM
+
+    Private Const SQL_SELECT As String = " SELECT [ProdAltUOM].*, [P_UOM].[Code] AS [UOMCode], [P_UOM].[Description] AS [UOMDescription], [Product].[Code] AS [ProductCode] " &
+                                         " FROM [ProdAltUOM] " &
+                                         " LEFT JOIN [Param] AS [P_UOM] ON [P_UOM].[ID] = [ProdAltUOM].[UOMID] " &
+                                         " LEFT JOIN [Product] ON [Product].[ID] = [ProdAltUOM].[ProductID] "
+
+    ' The text of a column, "" where the row lacks it or holds NULL.
+    Private Shared Function ColumnText(ByVal row As DataRow, ByVal sColumn As String) As String
+        If Not row.Table.Columns.Contains(sColumn) OrElse IsDBNull(row.Item(sColumn)) Then Return ""
+        Return row.Item(sColumn).ToString
+    End Function
+
+    Public Shared Function Populate_ProdAltUOM(ByVal row As DataRow, ByVal typConnection As IConnectionVars) As cls_ProdAltUOM
+        Dim typProdAltUOM As New cls_ProdAltUOM
+        Try
+            With typProdAltUOM
+                .ID = CLng(Val(ColumnText(row, "ID")))
+                .PrincipalID = CLng(Val(ColumnText(row, "PrincipalID")))
+                .ProductID = CLng(Val(ColumnText(row, "ProductID")))
+                .UOMID = CLng(Val(ColumnText(row, "UOMID")))
+                .ConversionQty = Val(ColumnText(row, "ConversionQty"))
+                .Length = Val(ColumnText(row, "Length"))
+                .Width = Val(ColumnText(row, "Width"))
+                .Height = Val(ColumnText(row, "Height"))
+                .Volume = Val(ColumnText(row, "Volume"))
+                .Weight = Val(ColumnText(row, "Weight"))
+                .ListPrice = Val(ColumnText(row, "ListPrice"))
+                If ColumnText(row, "ListPriceDate") <> "" Then .ListPriceDate = CDate(row.Item("ListPriceDate"))
+                .Saleable = CType(CInt(Val(ColumnText(row, "Saleable"))), YesNoType)
+                .CostPrice = Val(ColumnText(row, "CostPrice"))
+                .MinFillWeight = Val(ColumnText(row, "MinFillWeight"))
+                .MaxFillWeight = Val(ColumnText(row, "MaxFillWeight"))
+                .TargetWeight = Val(ColumnText(row, "TargetWeight"))
+                .DeclaredWeight = Val(ColumnText(row, "DeclaredWeight"))
+                .Description = ColumnText(row, "Description")
+                .PrincipalBarcode = ColumnText(row, "PrincipalBarcode")
+                .GTINBarcode = ColumnText(row, "GTINBarcode")
+                .SKU = ColumnText(row, "SKU")
+                .IsAltSalesUOM = CType(CInt(Val(ColumnText(row, "IsAltSalesUOM"))), YesNoType)
+                If ColumnText(row, "Active") <> "" Then .Active = CType(CInt(Val(ColumnText(row, "Active"))), YesNoType)
+                .CommodityID = CLng(Val(ColumnText(row, "CommodityID")))
+                ._UOM_Code = ColumnText(row, "UOMCode")
+                ._UOM_Description = ColumnText(row, "UOMDescription")
+                ._ProductCode = ColumnText(row, "ProductCode")
+            End With
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return typProdAltUOM
+    End Function
+
+    ''' <summary>
+    ''' The units that sCondition (with its own WHERE, on [ProdAltUOM]'s columns) selects, in
+    ''' sOrderBy's order (by conversion quantity when ""). Empty when none or on an error.
+    ''' </summary>
+    Public Shared Function GetProductUnitsOfMeasure(ByVal typConnection As IConnectionVars, ByVal sCondition As String, Optional ByVal sOrderBy As String = "") As List(Of cls_ProdAltUOM)
+        Dim lstUnits As New List(Of cls_ProdAltUOM)
+        Try
+            Dim sSQL As String = " SELECT * FROM ( " & SQL_SELECT & " ) AS [ProdAltUOM] " & sCondition
+            sSQL &= " ORDER BY " & If(sOrderBy = "", "[ConversionQty], [ID]", sOrderBy)
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+            Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
+                Case TrueFalseErrorType._Error
+                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                Case TrueFalseErrorType._False
+                    For Each row As DataRow In dtsDataset.Tables(0).Rows
+                        lstUnits.Add(Populate_ProdAltUOM(row, typConnection))
+                    Next
+            End Select
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return lstUnits
+    End Function
+
+    ' The first unit sCondition selects, or a blank one (ID 0).
+    Private Shared Function GetFirst(ByVal typConnection As IConnectionVars, ByVal sCondition As String, Optional ByVal sOrderBy As String = "") As cls_ProdAltUOM
+        Dim lstUnits As List(Of cls_ProdAltUOM) = GetProductUnitsOfMeasure(typConnection, sCondition, sOrderBy)
+        If lstUnits.Count = 0 Then Return New cls_ProdAltUOM
+        Return lstUnits(0)
+    End Function
+
+    ''' <summary>The unit with this [ProdAltUOM] ID (blank when there is none).</summary>
+    Public Shared Function GetProdAltUOM(ByVal lProdAltUOMID As Long, ByVal typConnection As IConnectionVars) As cls_ProdAltUOM
+        Return GetFirst(typConnection, " WHERE [ID] = " & lProdAltUOMID)
+    End Function
+
+    ''' <summary>
+    ''' The product's row for the UNIT_OF_MEASURE parameter lUOMID, the principal's own row first
+    ''' where the principal has one (blank when the product has no such unit).
+    ''' </summary>
+    Public Shared Function GetProdAltUOM(ByVal typConnection As IConnectionVars, ByVal lPrincipalID As Long, ByVal lProductID As Long, ByVal lUOMID As Long) As cls_ProdAltUOM
+        Return GetFirst(typConnection, " WHERE [ProductID] = " & lProductID & " AND [UOMID] = " & lUOMID,
+                        " CASE WHEN [PrincipalID] = " & lPrincipalID & " THEN 0 ELSE 1 END, [ID] ")
+    End Function
+
+    ''' <summary>
+    ''' The product's stock-on-hand unit (the row whose UOMID is the product's SOH_UOMID).
+    ''' </summary>
+    Public Shared Function GetProdAltUOM_SOH(ByVal lPrincipalID As Long, ByVal lProductID As Long, ByVal typConnection As IConnectionVars) As cls_ProdAltUOM
+        Return GetProdAltUOM(typConnection, lPrincipalID, lProductID, clsProduct.GetProductSOH_UOMID(lProductID, typConnection))
+    End Function
+
+    ''' <summary>
+    ''' The product's row for the unit lUOMID, or for its stock-on-hand unit when lUOMID is 0.
+    ''' </summary>
+    Public Shared Function GetProdAltUOM_ProdUOMID(ByVal lProductID As Long, ByVal typConnection As IConnectionVars, Optional ByVal lUOMID As Long = 0) As cls_ProdAltUOM
+        If lUOMID = 0 Then lUOMID = clsProduct.GetProductSOH_UOMID(lProductID, typConnection)
+        Return GetProdAltUOM(typConnection, -1, lProductID, lUOMID)
+    End Function
+
+    ''' <summary>The [ProdAltUOM] ID of the product's stock-on-hand unit (0 when it has none).</summary>
+    Public Shared Function GetProductSOH_UOMID(ByVal typConnection As IConnectionVars, ByVal lProductID As Long) As Long
+        Return GetProdAltUOM_SOH(-1, lProductID, typConnection).ID
+    End Function
+
+    ''' <summary>
+    ''' All the units of the product, the principal's own rows and those of no principal (-1 or
+    ''' 0); Nothing when it has none.
+    ''' </summary>
+    Public Shared Function Populate_ProdAltUOM_Cached(ByVal lPrincipalID As Long, ByVal lProductID As Long, ByVal typConnection As IConnectionVars) As cls_ProdAltUOM()
+        Dim lstUnits As List(Of cls_ProdAltUOM) = GetProductUnitsOfMeasure(typConnection, " WHERE [ProductID] = " & lProductID & " AND [PrincipalID] IN (-1, 0, " & lPrincipalID & ") ")
+        If lstUnits.Count = 0 Then Return Nothing
+        Return lstUnits.ToArray
+    End Function
+
+    ' The SET / VALUES list of a unit: column names and their SQL values.
+    Private Shared Function ColumnValues(ByVal typAltUOM As cls_ProdAltUOM, ByVal typConnection As IConnectionVars) As List(Of KeyValuePair(Of String, String))
+        Dim lstValues As New List(Of KeyValuePair(Of String, String))
+        With typAltUOM
+            For Each kvp In {New KeyValuePair(Of String, Object)("PrincipalID", .PrincipalID), New KeyValuePair(Of String, Object)("ProductID", .ProductID),
+                             New KeyValuePair(Of String, Object)("UOMID", .UOMID), New KeyValuePair(Of String, Object)("ConversionQty", .ConversionQty),
+                             New KeyValuePair(Of String, Object)("Length", .Length), New KeyValuePair(Of String, Object)("Width", .Width),
+                             New KeyValuePair(Of String, Object)("Height", .Height), New KeyValuePair(Of String, Object)("Volume", .Volume),
+                             New KeyValuePair(Of String, Object)("Weight", .Weight), New KeyValuePair(Of String, Object)("ListPrice", .ListPrice),
+                             New KeyValuePair(Of String, Object)("Saleable", CInt(.Saleable)), New KeyValuePair(Of String, Object)("CostPrice", .CostPrice),
+                             New KeyValuePair(Of String, Object)("MinFillWeight", .MinFillWeight), New KeyValuePair(Of String, Object)("MaxFillWeight", .MaxFillWeight),
+                             New KeyValuePair(Of String, Object)("TargetWeight", .TargetWeight), New KeyValuePair(Of String, Object)("DeclaredWeight", .DeclaredWeight),
+                             New KeyValuePair(Of String, Object)("IsAltSalesUOM", CInt(.IsAltSalesUOM)), New KeyValuePair(Of String, Object)("Active", CInt(.Active)),
+                             New KeyValuePair(Of String, Object)("CommodityID", .CommodityID)}
+                lstValues.Add(New KeyValuePair(Of String, String)(kvp.Key, Str(CDbl(kvp.Value)).Trim))
+            Next
+            lstValues.Add(New KeyValuePair(Of String, String)("ListPriceDate", If(.ListPriceDate = Date.MinValue, "NULL", typConnection.dbcConnector.Date2SQL(.ListPriceDate))))
+            lstValues.Add(New KeyValuePair(Of String, String)("Description", typConnection.dbcConnector.Str2SQL(.Description)))
+            lstValues.Add(New KeyValuePair(Of String, String)("PrincipalBarcode", typConnection.dbcConnector.Str2SQL(.PrincipalBarcode)))
+            lstValues.Add(New KeyValuePair(Of String, String)("GTINBarcode", typConnection.dbcConnector.Str2SQL(.GTINBarcode)))
+            lstValues.Add(New KeyValuePair(Of String, String)("SKU", typConnection.dbcConnector.Str2SQL(.SKU)))
+        End With
+        Return lstValues
+    End Function
+
+    ''' <summary>
+    ''' The INSERT of the unit, for a caller's batch; a non-empty sProductIDExpression (a SQL
+    ''' variable or value) stands in for its ProductID.
+    ''' </summary>
+    Public Shared Function GetSQL_Insert_ProdAltUOM(ByVal typAltUOM As cls_ProdAltUOM, ByVal sProductIDExpression As String, ByVal typConnection As IConnectionVars) As String
+        Dim sSQL As String = ""
+        Try
+            Dim lstValues As List(Of KeyValuePair(Of String, String)) = ColumnValues(typAltUOM, typConnection)
+            If sProductIDExpression <> "" Then lstValues(1) = New KeyValuePair(Of String, String)("ProductID", sProductIDExpression)
+            sSQL = " INSERT INTO [ProdAltUOM] ([" & String.Join("], [", lstValues.Select(Function(kvp) kvp.Key)) & "]) VALUES (" & String.Join(", ", lstValues.Select(Function(kvp) kvp.Value)) & ") "
+        Catch ex As Exception
+            sSQL = "EXEC LogCriticalError '" & System.Reflection.MethodBase.GetCurrentMethod().Name & "'"
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return sSQL
+    End Function
+
+    ''' <summary>
+    ''' The UPDATE of the unit, for a caller's batch; sIDExpression (a SQL variable or value)
+    ''' names the row, the unit's own ID when "".
+    ''' </summary>
+    Public Shared Function GetSQL_Update_ProdAltUOM(ByVal typAltUOM As cls_ProdAltUOM, ByVal typConnection As IConnectionVars, Optional ByVal sIDExpression As String = "") As String
+        Dim sSQL As String = ""
+        Try
+            sSQL = " UPDATE [ProdAltUOM] SET " & String.Join(", ", ColumnValues(typAltUOM, typConnection).Select(Function(kvp) "[" & kvp.Key & "] = " & kvp.Value))
+            sSQL &= " WHERE [ID] = " & If(sIDExpression = "", CStr(typAltUOM.ID), sIDExpression)
+        Catch ex As Exception
+            sSQL = "EXEC LogCriticalError '" & System.Reflection.MethodBase.GetCurrentMethod().Name & "'"
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return sSQL
+    End Function
+
+End Class

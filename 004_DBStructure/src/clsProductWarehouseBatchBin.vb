@@ -1,0 +1,234 @@
+Imports LANTAVIA.Entities
+Imports LANTAVIA.Enums
+Imports LANTAVIA.Interfaces
+
+''' <summary>
+''' The stock of a product per warehouse, principal, bin, batch, grade, dates and stock notes
+''' ([WMS_ProdWHBatchBin]): its stock on hand (SOHQty) and the part reserved for orders
+''' (ReservedQty). Stock transactions move it (UpdateStockLevels), together with the batch level
+''' (clsProductWarehouseBatch) and the product's warehouse level ([WMS_ProdWH]).
+''' </summary>
+Public Class clsProductWarehouseBatchBin
+
+    Public Shared Function GetSQL_WMS_ProdWHBatchBin(ByVal typConnection As IConnectionVars, Optional ByVal sCondition As String = "") As String
+        Return " SELECT [WMS_ProdWHBatchBin].* FROM [WMS_ProdWHBatchBin] " & sCondition
+    End Function
+
+    Public Shared Function Populate_WMS_ProdWHBatchBin(ByVal row As DataRow, ByVal typConnection As IConnectionVars) As cls_WMS_ProdWHBatchBin
+        Dim typBatchBin As New cls_WMS_ProdWHBatchBin
+        Try
+            clsCustomerOrderLine.FillFromRow(typBatchBin, row)
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return typBatchBin
+    End Function
+
+    ' The first row sCondition selects, or a blank one (ID 0).
+    Private Shared Function GetFirst(ByVal sCondition As String, ByVal typConnection As IConnectionVars) As cls_WMS_ProdWHBatchBin
+        Try
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_WMS_ProdWHBatchBin(typConnection, sCondition & " ORDER BY [ID] "))
+            Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
+                Case TrueFalseErrorType._Error
+                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                Case TrueFalseErrorType._False
+                    Return Populate_WMS_ProdWHBatchBin(dtsDataset.Tables(0).Rows(0), typConnection)
+            End Select
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return New cls_WMS_ProdWHBatchBin
+    End Function
+
+    ' The WHERE of the row holding one key; a date of year 1 means none (NULL).
+    Private Shared Function GetSQL_KeyCondition(ByVal lPrincipalID As Long, ByVal lProductID As Long, ByVal lWarehouseID As Long, ByVal lBinLocationID As Long,
+                                                ByVal sSerialBatch As String, ByVal lGradeID As Long, ByVal dteUseByDate As Date, ByVal dteMfgDate As Date,
+                                                ByVal lStockNotesID As Long, ByVal typConnection As IConnectionVars) As String
+        Dim sSQL As String = " WHERE [ProductID] = " & lProductID & " AND [WarehouseID] = " & lWarehouseID & " AND [BinLocationID] = " & lBinLocationID
+        sSQL &= " AND [PrincipalID] = " & lPrincipalID
+        sSQL &= " AND [Serial_Batch] = " & typConnection.dbcConnector.Str2SQL(If(sSerialBatch, ""))
+        sSQL &= " AND [GradeID] = " & lGradeID
+        sSQL &= If(dteUseByDate.Year > 1, " AND [UseByDate] = " & typConnection.dbcConnector.Date2SQL(dteUseByDate), " AND [UseByDate] IS NULL ")
+        sSQL &= If(dteMfgDate.Year > 1, " AND [MfgDate] = " & typConnection.dbcConnector.Date2SQL(dteMfgDate), " AND [MfgDate] IS NULL ")
+        If lStockNotesID >= 0 Then sSQL &= " AND [StockNotesID] = " & lStockNotesID
+        Return sSQL
+    End Function
+
+    ''' <summary>The row with this ID (blank when there is none).</summary>
+    Public Shared Function GetWMS_ProdWHBatchBin(ByVal lProdWHBatchBinID As Long, ByVal typConnection As IConnectionVars) As cls_WMS_ProdWHBatchBin
+        Return GetFirst(" WHERE [ID] = " & lProdWHBatchBinID, typConnection)
+    End Function
+
+    ''' <summary>The row a stock transaction moves (blank when there is none yet).</summary>
+    Public Shared Function GetWMS_ProdWHBatchBin(ByVal typTransaction As cls_WMS_StockTransaction, ByVal typConnection As IConnectionVars) As cls_WMS_ProdWHBatchBin
+        With typTransaction
+            Return GetFirst(GetSQL_KeyCondition(.PrincipalID, .ProductID, .WarehouseID, .BinLocationID, .Serial_Batch, .GradeID, .UseByDate, .MfgDate, .StockNotesID, typConnection), typConnection)
+        End With
+    End Function
+
+    ''' <summary>
+    ''' The first row of the product in the bin with this batch, grade and dates, whatever its
+    ''' principal and stock notes (blank when there is none).
+    ''' </summary>
+    Public Shared Function GetProdWHBatchBin(ByVal lProductID As Long, ByVal lWarehouseID As Long, ByVal lBinLocationID As Long, ByVal lGradeID As Long, ByVal sSerialBatch As String,
+                                             ByVal dteMfgDate As Date, ByVal dteUseByDate As Date, ByVal typConnection As IConnectionVars) As cls_WMS_ProdWHBatchBin
+        Dim sCondition As String = " WHERE [ProductID] = " & lProductID & " AND [WarehouseID] = " & lWarehouseID & " AND [BinLocationID] = " & lBinLocationID &
+                                   " AND [GradeID] = " & lGradeID & " AND [Serial_Batch] = " & typConnection.dbcConnector.Str2SQL(If(sSerialBatch, ""))
+        sCondition &= If(dteUseByDate.Year > 1, " AND [UseByDate] = " & typConnection.dbcConnector.Date2SQL(dteUseByDate), " AND [UseByDate] IS NULL ")
+        sCondition &= If(dteMfgDate.Year > 1, " AND [MfgDate] = " & typConnection.dbcConnector.Date2SQL(dteMfgDate), " AND [MfgDate] IS NULL ")
+        Return GetFirst(sCondition, typConnection)
+    End Function
+
+    ''' <summary>The first row of the product in the bin (blank when there is none).</summary>
+    Public Shared Function GetProdWHBatchBin(ByVal lProductID As Long, ByVal lWarehouseID As Long, ByVal lBinLocationID As Long, ByVal typConnection As IConnectionVars) As cls_WMS_ProdWHBatchBin
+        Return GetFirst(" WHERE [ProductID] = " & lProductID & " AND [WarehouseID] = " & lWarehouseID & " AND [BinLocationID] = " & lBinLocationID, typConnection)
+    End Function
+
+    ' Inserts an empty row (no stock) for the key of typBatchBin, in the caller's transaction if
+    ' one is open; its new ID, or -1 on a failure.
+    Private Shared Function InsertEmptyRow(ByVal typBatchBin As cls_WMS_ProdWHBatchBin, ByVal typConnection As IConnectionVars) As Long
+        Dim htParameters As New Hashtable
+        With typBatchBin
+            htParameters("@PrincipalID") = .PrincipalID
+            htParameters("@ProductID") = .ProductID
+            htParameters("@WarehouseID") = .WarehouseID
+            htParameters("@BinLocationID") = .BinLocationID
+            htParameters("@GradeID") = .GradeID
+            htParameters("@Serial_Batch") = If(.Serial_Batch, "")
+            htParameters("@UseByDate") = If(.UseByDate.Year > 1, CObj(.UseByDate), DBNull.Value)
+            htParameters("@MfgDate") = If(.MfgDate.Year > 1, CObj(.MfgDate), DBNull.Value)
+            htParameters("@StockNotesID") = .StockNotesID
+        End With
+        Dim sSQL As String = " INSERT INTO [WMS_ProdWHBatchBin] ([PrincipalID], [ProductID], [WarehouseID], [BinLocationID], [GradeID], [Serial_Batch], [UseByDate], [MfgDate], " &
+                             " [StockNotesID], [SOHQty], [ReservedQty], [Active], [InStockTake]) " &
+                             " VALUES (@PrincipalID, @ProductID, @WarehouseID, @BinLocationID, @GradeID, @Serial_Batch, @UseByDate, @MfgDate, @StockNotesID, 0, 0, 1, 0) "
+        Dim bOK As Boolean
+        If typConnection.dbcConnector.IsInTransaction Then
+            bOK = typConnection.dbcConnector.ExecTransaction(sSQL, htParameters)
+        Else
+            bOK = typConnection.dbcConnector.ExecSQL(sSQL, htParameters)
+        End If
+        If Not bOK Then Return -1
+        Return typConnection.dbcConnector.Identity
+    End Function
+
+    ''' <summary>
+    ''' Adds an empty row for the product in the bin (no batch, grade 0, no dates) unless one is
+    ''' there; the row's ID, or -1 on a failure.
+    ''' </summary>
+    Public Shared Function CreateDefaultEntry(ByVal lProductID As Long, ByVal lWarehouseID As Long, ByVal lBinLocationID As Long, ByVal lPrincipalID As Long, ByVal typConnection As IConnectionVars) As Long
+        Try
+            Dim typBatchBin As New cls_WMS_ProdWHBatchBin With {.ProductID = lProductID, .WarehouseID = lWarehouseID, .BinLocationID = lBinLocationID, .PrincipalID = lPrincipalID}
+            Dim typExisting As cls_WMS_ProdWHBatchBin = GetFirst(GetSQL_KeyCondition(lPrincipalID, lProductID, lWarehouseID, lBinLocationID, "", 0, Date.MinValue, Date.MinValue, 0, typConnection), typConnection)
+            If typExisting.ID > 0 Then Return typExisting.ID
+            Return InsertEmptyRow(typBatchBin, typConnection)
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return -1
+    End Function
+
+    ''' <summary>
+    ''' Adds an empty row for the key of typBatchBin when there is none: 0 when the row was there,
+    ''' the new row's ID when it was added, -1 on a failure.
+    ''' </summary>
+    Public Shared Function CreateDefaultEntryIfMissing(ByVal typBatchBin As cls_WMS_ProdWHBatchBin, ByVal typConnection As IConnectionVars) As Long
+        Try
+            With typBatchBin
+                If GetFirst(GetSQL_KeyCondition(.PrincipalID, .ProductID, .WarehouseID, .BinLocationID, .Serial_Batch, .GradeID, .UseByDate, .MfgDate, .StockNotesID, typConnection), typConnection).ID > 0 Then Return 0
+            End With
+            Return InsertEmptyRow(typBatchBin, typConnection)
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return -1
+    End Function
+
+    ''' <summary>
+    ''' The UPDATE that adds dReservedAmt to ReservedQty and dSOHAmt to SOHQty of the row with this
+    ''' ID; "" when both are 0.
+    ''' </summary>
+    Public Shared Function GetSQL_IncreaseAmounts(ByVal dReservedAmt As Double, ByVal dSOHAmt As Double, ByVal lProdWHBatchBinID As Long, ByVal typConnection As IConnectionVars) As String
+        Dim lstAmounts As New List(Of String)
+        If dReservedAmt <> 0 Then lstAmounts.Add(" [ReservedQty] = [ReservedQty] + " & Str(dReservedAmt).Trim)
+        If dSOHAmt <> 0 Then lstAmounts.Add(" [SOHQty] = [SOHQty] + " & Str(dSOHAmt).Trim)
+        If lstAmounts.Count = 0 Then Return ""
+        Return " UPDATE [WMS_ProdWHBatchBin] SET " & String.Join(", ", lstAmounts) & " WHERE [ID] = " & lProdWHBatchBinID & vbNewLine
+    End Function
+
+    ''' <summary>
+    ''' The UPDATE that adds the transaction's quantity to the ReservedQty (bReserved) or the
+    ''' SOHQty of the row holding its key, whatever its stock notes.
+    ''' </summary>
+    Public Shared Function GetSQL_IncreaseAmounts(ByVal typTransaction As cls_WMS_StockTransaction, ByVal typConnection As IConnectionVars, ByVal bReserved As Boolean) As String
+        With typTransaction
+            Return " UPDATE [WMS_ProdWHBatchBin] SET " & If(bReserved, "[ReservedQty] = [ReservedQty] + ", "[SOHQty] = [SOHQty] + ") & Str(CDbl(.Qty)).Trim &
+                   GetSQL_KeyCondition(.PrincipalID, .ProductID, .WarehouseID, .BinLocationID, .Serial_Batch, .GradeID, .UseByDate, .MfgDate, -1, typConnection).Replace(" AND [PrincipalID] = " & .PrincipalID, "") & vbNewLine
+        End With
+    End Function
+
+    ''' <summary>
+    ''' Applies stock transactions (signed quantities, already stored) to the stock levels, in the
+    ''' caller's open transaction: each moves the SOHQty of its bin row (created when missing) and
+    ''' stamps LastMovement (and LastReceiptDate for a receipt), the batch level
+    ''' (clsProductWarehouseBatch) and the product's [WMS_ProdWH] row. Unless bAllowNegative, a bin
+    ''' whose stock would fall below 0 fails the lot. A reversed pick's transactions carry the
+    ''' reversal's sign already (bReversePick). Failures are logged, and from the server
+    ''' (bFromServer) only logged, not shown. False on the first failure.
+    ''' </summary>
+    Public Shared Function UpdateStockLevels(ByVal lstTransactions As IEnumerable(Of cls_WMS_StockTransaction), ByVal typConnection As IConnectionVars,
+                                             Optional ByVal bAllowNegative As Boolean = False, Optional ByVal bReversePick As Boolean = False,
+                                             Optional ByVal bFromServer As Boolean = False) As Boolean
+        Try
+            If lstTransactions Is Nothing Then Return True
+            For Each typTransaction As cls_WMS_StockTransaction In lstTransactions
+                If typTransaction.Qty = 0 Then Continue For
+                Dim typBatchBin As cls_WMS_ProdWHBatchBin = GetWMS_ProdWHBatchBin(typTransaction, typConnection)
+                If typBatchBin.ID = 0 Then
+                    With typTransaction
+                        typBatchBin = New cls_WMS_ProdWHBatchBin With {.PrincipalID = typTransaction.PrincipalID, .ProductID = typTransaction.ProductID, .WarehouseID = typTransaction.WarehouseID,
+                                                                       .BinLocationID = typTransaction.BinLocationID, .GradeID = typTransaction.GradeID, .Serial_Batch = typTransaction.Serial_Batch,
+                                                                       .UseByDate = typTransaction.UseByDate, .MfgDate = typTransaction.MfgDate, .StockNotesID = typTransaction.StockNotesID}
+                    End With
+                    typBatchBin.ID = InsertEmptyRow(typBatchBin, typConnection)
+                    If typBatchBin.ID <= 0 Then Return Failed("UpdateStockLevels: the stock row of product " & typTransaction.ProductID & " could not be created.", bFromServer, typConnection)
+                End If
+                If Not bAllowNegative AndAlso typTransaction.Qty < 0 AndAlso CDec(typBatchBin.SOHQty) + typTransaction.Qty < 0 Then
+                    Return Failed("UpdateStockLevels: product " & typTransaction.ProductID & " in bin " & typTransaction.BinLocationID & " holds " & typBatchBin.SOHQty &
+                                  ", less than the " & -typTransaction.Qty & " taken.", bFromServer, typConnection)
+                End If
+
+                Dim sSQL As String = " UPDATE [WMS_ProdWHBatchBin] SET [SOHQty] = [SOHQty] + " & Str(CDbl(typTransaction.Qty)).Trim & ", [LastMovement] = GETDATE() "
+                If typTransaction.Qty > 0 Then sSQL &= ", [LastReceiptDate] = GETDATE() "
+                sSQL &= " WHERE [ID] = " & typBatchBin.ID
+                If Not typConnection.dbcConnector.ExecTransaction(sSQL) Then Return Failed("UpdateStockLevels: " & sSQL, bFromServer, typConnection)
+
+                If Not clsProductWarehouseBatch.UpdateWMS_ProdWHBatch(typTransaction, typConnection) Then Return Failed("UpdateStockLevels: the batch level of product " & typTransaction.ProductID & " was not updated.", bFromServer, typConnection)
+
+                sSQL = " UPDATE [WMS_ProdWH] SET [SOHQty] = [SOHQty] + " & Str(CDbl(typTransaction.Qty)).Trim &
+                       " WHERE [WarehouseID] = " & typTransaction.WarehouseID & " AND [ProductID] = " & typTransaction.ProductID & " AND [PrincipalID] = " & typTransaction.PrincipalID
+                If Not typConnection.dbcConnector.ExecTransaction(sSQL) Then Return Failed("UpdateStockLevels: " & sSQL, bFromServer, typConnection)
+            Next
+            Return True
+        Catch ex As Exception
+            If bFromServer Then
+                typConnection.chlHandler.LogError(System.Reflection.MethodBase.GetCurrentMethod().Name, ex.ToString)
+            Else
+                typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+            End If
+        End Try
+        Return False
+    End Function
+
+    ' Logs why a stock update failed (and shows it unless from the server); always False.
+    Private Shared Function Failed(ByVal sReason As String, ByVal bFromServer As Boolean, ByVal typConnection As IConnectionVars) As Boolean
+        Dim exError As Exception = If(typConnection.dbcConnector.GetErrorException, New Exception(sReason))
+        If bFromServer Then
+            typConnection.chlHandler.LogError("UpdateStockLevels", sReason & " " & exError.Message)
+        Else
+            typConnection.chlHandler.Err_Handler("UpdateStockLevels", exError, MsgBoxStyle.Critical)
+        End If
+        Return False
+    End Function
+
+End Class

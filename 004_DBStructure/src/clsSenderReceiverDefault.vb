@@ -1,0 +1,54 @@
+''' <summary>
+''' Reads the pricing defaults set for a sender, receiver and debtor (SenderReceiverDefault), such
+''' as whether the consignment minimum and hand unload charges apply.
+''' </summary>
+Public Class clsSenderReceiverDefault
+
+    ''' <summary>
+    ''' The active defaults for the sender, receiver and debtor. 0 in a stored column stands for any
+    ''' value, and the row naming the most of the three wins; a new (empty) set when none.
+    ''' </summary>
+    Public Shared Function GetSenderReceiverDefault(ByVal lSenderID As Long, ByVal lReceiverID As Long, ByVal lDebtorID As Long, ByVal typConnection As IConnectionVars) As cls_SenderReceiverDefault
+        Dim typDefault As New cls_SenderReceiverDefault
+        Try
+            Dim sSQL As String = "SELECT * FROM [SenderReceiverDefault] WHERE [Active] = 1" &
+                                 " AND [SenderID] IN (0, " & lSenderID & ") AND [ReceiverID] IN (0, " & lReceiverID & ") AND [DebtorID] IN (0, " & lDebtorID & ")" &
+                                 " AND ([SenderID] <> 0 OR [ReceiverID] <> 0 OR [DebtorID] <> 0)" &
+                                 " ORDER BY [DebtorID] DESC, [SenderID] DESC, [ReceiverID] DESC, [ID]"
+            Dim dtsDefaults As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+            Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDefaults)
+                Case TrueFalseErrorType.Error
+                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                Case TrueFalseErrorType.False
+                    Dim drwDefault As DataRow = dtsDefaults.Tables(0).Rows(0)
+                    With typDefault
+                        .ID = Val(ColumnValue(drwDefault, "ID"))
+                        .SenderID = Val(ColumnValue(drwDefault, "SenderID"))
+                        .ReceiverID = Val(ColumnValue(drwDefault, "ReceiverID"))
+                        .DebtorID = Val(ColumnValue(drwDefault, "DebtorID"))
+                        .ApplyConMinimumFlag = Val(ColumnValue(drwDefault, "ApplyConMinimumFlag"))
+                        .DoNotApplyConMinimumFlag = Val(ColumnValue(drwDefault, "DoNotApplyConMinimumFlag"))
+                        .ApplyHandUnloadFlag = Val(ColumnValue(drwDefault, "ApplyHandUnloadFlag"))
+                        .DoNotApplyHandUnloadFlag = Val(ColumnValue(drwDefault, "DoNotApplyHandUnloadFlag"))
+                        .MandatoryCubicFlag = Val(ColumnValue(drwDefault, "MandatoryCubicFlag"))
+                        .MandatoryWeightFlag = Val(ColumnValue(drwDefault, "MandatoryWeightFlag"))
+                        .ConsolidateInwardConsignments = Val(ColumnValue(drwDefault, "ConsolidateInwardConsignments"))
+                        .Active = Val(ColumnValue(drwDefault, "Active"))
+                        .CreatedByID = Val(ColumnValue(drwDefault, "CreatedByID"))
+                        .UpdatedByID = Val(ColumnValue(drwDefault, "UpdatedByID"))
+                        If ColumnValue(drwDefault, "DateCreated") <> "" Then .DateCreated = CDate(drwDefault("DateCreated"))
+                        If ColumnValue(drwDefault, "LastUpdated") <> "" Then .LastUpdated = CDate(drwDefault("LastUpdated"))
+                    End With
+            End Select
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return typDefault
+    End Function
+
+    Private Shared Function ColumnValue(ByVal drwRow As DataRow, ByVal sColumn As String) As String
+        If Not drwRow.Table.Columns.Contains(sColumn) OrElse IsDBNull(drwRow(sColumn)) Then Return ""
+        Return drwRow(sColumn).ToString
+    End Function
+
+End Class
