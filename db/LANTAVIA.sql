@@ -95,7 +95,17 @@ CREATE TABLE [SQL_Statements] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Name] nvarchar(100) NOT NULL,
     [SQL_Statement] nvarchar(max) NULL,
-    [Order_By] nvarchar(255) NULL
+    [Order_By] nvarchar(255) NULL,
+    [ManualList] int NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [IncludeSummary] int NOT NULL DEFAULT 0,
+    [IsModified] int NOT NULL DEFAULT 0,
+    [PreventInstantSearch] int NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [Title] nvarchar(255) NULL,
+    [DontAutoResize] int NOT NULL DEFAULT 0,
+    [AllowSavingColumns] int NOT NULL DEFAULT 0
 )
 GO
 
@@ -104,11 +114,41 @@ CREATE TABLE [GridInfo] (
     [Name] nvarchar(100) NOT NULL,
     [DBFieldName] nvarchar(100) NOT NULL,
     [HeaderText] nvarchar(100) NULL,
+    [FieldType] int NOT NULL DEFAULT 0,
     [Format] nvarchar(50) NULL,
     [Position] int NOT NULL DEFAULT 0,
     [ColWidth] int NOT NULL DEFAULT 100,
+    [WebColWidth] nvarchar(20) NULL,
+    [FixedWidth] int NOT NULL DEFAULT 0,
     [Alignment] int NOT NULL DEFAULT 0,
-    [ReadonlyFlag] int NOT NULL DEFAULT 0
+    [Search_Type] int NOT NULL DEFAULT 0,
+    [Search_IsDefault] int NOT NULL DEFAULT 0,
+    [Search_Category] int NOT NULL DEFAULT 0,
+    [IsWideColumn] int NOT NULL DEFAULT 0,
+    [IsReferenceField] int NOT NULL DEFAULT 0,
+    [ParameterName] nvarchar(100) NULL,
+    [MenuName] nvarchar(100) NULL,
+    [IsDisplayingCode] int NOT NULL DEFAULT 0,
+    [SummaryType] int NOT NULL DEFAULT 0,
+    [URLFormat] nvarchar(255) NULL,
+    [URLDataField] nvarchar(100) NULL,
+    [ReadonlyFlag] int NOT NULL DEFAULT 0,
+    [Target] nvarchar(50) NULL,
+    [WebImageHeight] nvarchar(20) NULL,
+    [EditorType] int NOT NULL DEFAULT 0,
+    [ColumnHeaderImageID] bigint NOT NULL DEFAULT 0,
+    [IsAlwaysExport] int NOT NULL DEFAULT 0,
+    [WebTooltip] nvarchar(255) NULL,
+    [GenerateWhereFieldName] nvarchar(100) NULL
+)
+GO
+
+CREATE TABLE [GridInfo_ML] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [GridInfoID] bigint NOT NULL,
+    [LanguageID] bigint NOT NULL,
+    [HeaderText] nvarchar(100) NULL,
+    [ColWidth] int NOT NULL DEFAULT 100
 )
 GO
 
@@ -300,7 +340,7 @@ CREATE TABLE [PricingEffectiveDate] (
     [DateUpdated] datetime NULL,
     [SupplierID] bigint NOT NULL DEFAULT 0,
     [ClaimAmount] decimal(18,6) NOT NULL DEFAULT 0,
-    [MaximumQtyType] int NOT NULL DEFAULT 0,
+    [MaximumQtyTypeEnum] int NOT NULL DEFAULT 0,
     [MaximumQty] decimal(18,6) NOT NULL DEFAULT 0,
     [Comments] nvarchar(max) NULL
 )
@@ -407,6 +447,64 @@ CREATE TABLE [PromotionPriceAltProduct] (
 )
 GO
 
+CREATE TABLE [PriceLevel] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(20) NOT NULL,
+    [Description] nvarchar(100) NULL,
+    [DiscountLevel] bigint NOT NULL DEFAULT 0,
+    [DefaultDiscount] float NOT NULL DEFAULT 0,
+    [MarkUpPercent] decimal(18,6) NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [LastUpdated] datetime NULL,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [Editable] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [ProductPriceLevel] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NOT NULL,
+    [UOMID] bigint NOT NULL DEFAULT 0,
+    [EffectiveDate] datetime NULL,
+    [PriceLevelID] bigint NOT NULL,
+    [Price] float NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [ProductGroupID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PricingMethodPriority] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(20) NOT NULL,
+    [Description] nvarchar(100) NULL,
+    [Priority] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [LastUpdated] datetime NULL,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [EnumID] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PricingQuantityBreak] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PricingEffectiveDateID] bigint NOT NULL,
+    [QtyFrom] decimal(18,6) NOT NULL DEFAULT 0,
+    [QtyTo] decimal(18,6) NOT NULL DEFAULT 0,
+    [FixedValue] decimal(18,6) NOT NULL DEFAULT 0,
+    [ValuePerUnit] decimal(18,6) NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [UserPrinterPreferences] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [UserID] bigint NOT NULL,
+    [ReportItemID] bigint NOT NULL DEFAULT 0,
+    [Destination] int NOT NULL DEFAULT 0,
+    [PrinterName] nvarchar(255) NULL
+)
+GO
+
 CREATE TABLE [ClientPreferences] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [GroupNameID] bigint NOT NULL DEFAULT 0,
@@ -420,7 +518,184 @@ CREATE TABLE [ClientPreferences] (
 )
 GO
 
--- ---------------------------------------------------------------- Server sessions (003_TalleRel)
+-- ---------------------------------------------------------------- System, branches, warehouses, work centres (004_DBStructure)
+
+CREATE TABLE [ModulesAvailable] (
+    [ID] int NOT NULL PRIMARY KEY,
+    [Description] nvarchar(100) NULL,
+    [Installed] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [AuditLog] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [AuditTime] datetime NULL,
+    [SourceEnum] int NOT NULL DEFAULT 0,
+    [ActionEnum] int NOT NULL DEFAULT 0,
+    [SourceIPAddress] nvarchar(50) NULL,
+    [SourcePCName] nvarchar(100) NULL,
+    [ReferenceCode] nvarchar(100) NULL,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [LangID] bigint NOT NULL DEFAULT 1,
+    [VersionNumber] nvarchar(50) NULL,
+    [Description] nvarchar(max) NULL,
+    [AuditLogStandardMessageID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [Branch] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(20) NOT NULL,
+    [Name] nvarchar(100) NULL
+)
+GO
+
+CREATE TABLE [WMS_Warehouse] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(20) NOT NULL,
+    [Description] nvarchar(100) NULL,
+    [AddressID] bigint NOT NULL DEFAULT 0,
+    [BranchID] bigint NOT NULL DEFAULT 0,
+    [ContactPerson] nvarchar(100) NULL,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [UserDef1] nvarchar(255) NULL, [UserDef2] nvarchar(255) NULL, [UserDef3] nvarchar(255) NULL, [UserDef4] nvarchar(255) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [LastUpdated] datetime NULL,
+    [SingleBinProduct] int NOT NULL DEFAULT 0,
+    [InStocktake] int NOT NULL DEFAULT 0,
+    [RequireDefaultBin] int NOT NULL DEFAULT 0,
+    [DepotID] bigint NOT NULL DEFAULT 0,
+    [WIPBinLocationID] bigint NOT NULL DEFAULT 0,
+    [FGBinLocationID] bigint NOT NULL DEFAULT 0,
+    [ReceiptLocationID] bigint NOT NULL DEFAULT 0,
+    [DespatchLocationID] bigint NOT NULL DEFAULT 0,
+    [CrossDockBinLocationID] bigint NOT NULL DEFAULT 0,
+    [RFBarcodeFlag] int NOT NULL DEFAULT 0,
+    [OperatorPickFlag] int NOT NULL DEFAULT 0,
+    [IsShipper] int NOT NULL DEFAULT 0,
+    [ParentWarehouseID] bigint NOT NULL DEFAULT 0,
+    [UseCycleCounting] int NOT NULL DEFAULT 0,
+    [LocalServerMachineName] nvarchar(100) NULL,
+    [DropShipLocationID] bigint NOT NULL DEFAULT 0,
+    [WarehouseImage] nvarchar(255) NULL,
+    [SenderReceiverID] bigint NOT NULL DEFAULT 0,
+    [OrderNumberPrefix] nvarchar(20) NULL,
+    [StkTransferAdjustmentsLocationID] bigint NOT NULL DEFAULT 0,
+    [AllocationSequence] int NOT NULL DEFAULT 0,
+    [DaysInAdvance] int NOT NULL DEFAULT 0,
+    [CutOffTime] datetime NULL,
+    [AutoCreateCrossDockOrders] int NOT NULL DEFAULT 0,
+    [GUID] nvarchar(50) NULL
+)
+GO
+
+CREATE TABLE [WMS_Warehouse_ML] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [WMS_WarehouseID] bigint NOT NULL,
+    [LanguageID] bigint NOT NULL,
+    [Code] nvarchar(20) NULL,
+    [Description] nvarchar(100) NULL,
+    [ContactPerson] nvarchar(100) NULL,
+    [UserDef1] nvarchar(255) NULL, [UserDef2] nvarchar(255) NULL, [UserDef3] nvarchar(255) NULL, [UserDef4] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [MFG_WorkCentre] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(20) NOT NULL,
+    [Description] nvarchar(100) NULL,
+    [ComponentsWhsID] bigint NOT NULL DEFAULT 0,
+    [FinGoodsWhsID] bigint NOT NULL DEFAULT 0,
+    [FinGoodsBinID] bigint NOT NULL DEFAULT 0,
+    [GroupJobComplete] bigint NOT NULL DEFAULT 0,
+    [NonSpecificLabour] int NOT NULL DEFAULT 0,
+    [DirectHour] decimal(18,6) NOT NULL DEFAULT 0,
+    [OverheadPerc] decimal(18,6) NOT NULL DEFAULT 0,
+    [Offsite] int NOT NULL DEFAULT 0,
+    [IsAutoComplete] int NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [MFG_WorkCentre_ML] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [WorkCentreID] bigint NOT NULL,
+    [LanguageID] bigint NOT NULL,
+    [Code] nvarchar(20) NULL,
+    [Description] nvarchar(100) NULL
+)
+GO
+
+CREATE TABLE [MFG_WorkCentreShift] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [WorkCentreID] bigint NOT NULL,
+    [ShiftID] bigint NOT NULL,
+    [Preference] int NOT NULL DEFAULT 0
+)
+GO
+
+-- ---------------------------------------------------------------- Custom fields of debtors, creditors and products (004_DBStructure)
+
+CREATE TABLE [DebtorCustomField] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DebtorID] bigint NOT NULL,
+    [CustomField1] nvarchar(255) NULL, [CustomField2] nvarchar(255) NULL, [CustomField3] nvarchar(255) NULL, [CustomField4] nvarchar(255) NULL, [CustomField5] nvarchar(255) NULL,
+    [CustomField6] nvarchar(255) NULL, [CustomField7] nvarchar(255) NULL, [CustomField8] nvarchar(255) NULL, [CustomField9] nvarchar(255) NULL, [CustomField10] nvarchar(255) NULL,
+    [CustomField11] nvarchar(255) NULL, [CustomField12] nvarchar(255) NULL, [CustomField13] nvarchar(255) NULL, [CustomField14] nvarchar(255) NULL, [CustomField15] nvarchar(255) NULL,
+    [CustomField16] nvarchar(255) NULL, [CustomField17] nvarchar(255) NULL, [CustomField18] nvarchar(255) NULL, [CustomField19] nvarchar(255) NULL, [CustomField20] nvarchar(255) NULL,
+    [CustomField21] nvarchar(255) NULL, [CustomField22] nvarchar(255) NULL, [CustomField23] nvarchar(255) NULL, [CustomField24] nvarchar(255) NULL, [CustomField25] nvarchar(255) NULL,
+    [CustomField26] nvarchar(255) NULL, [CustomField27] nvarchar(255) NULL, [CustomField28] nvarchar(255) NULL, [CustomField29] nvarchar(255) NULL, [CustomField30] nvarchar(255) NULL,
+    [CustomField31] nvarchar(255) NULL, [CustomField32] nvarchar(255) NULL, [CustomField33] nvarchar(255) NULL, [CustomField34] nvarchar(255) NULL, [CustomField35] nvarchar(255) NULL,
+    [CustomField36] nvarchar(255) NULL, [CustomField37] nvarchar(255) NULL, [CustomField38] nvarchar(255) NULL, [CustomField39] nvarchar(255) NULL, [CustomField40] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [CreditorCustomField] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CreditorID] bigint NOT NULL,
+    [CustomField1] nvarchar(255) NULL, [CustomField2] nvarchar(255) NULL, [CustomField3] nvarchar(255) NULL, [CustomField4] nvarchar(255) NULL, [CustomField5] nvarchar(255) NULL,
+    [CustomField6] nvarchar(255) NULL, [CustomField7] nvarchar(255) NULL, [CustomField8] nvarchar(255) NULL, [CustomField9] nvarchar(255) NULL, [CustomField10] nvarchar(255) NULL,
+    [CustomField11] nvarchar(255) NULL, [CustomField12] nvarchar(255) NULL, [CustomField13] nvarchar(255) NULL, [CustomField14] nvarchar(255) NULL, [CustomField15] nvarchar(255) NULL,
+    [CustomField16] nvarchar(255) NULL, [CustomField17] nvarchar(255) NULL, [CustomField18] nvarchar(255) NULL, [CustomField19] nvarchar(255) NULL, [CustomField20] nvarchar(255) NULL,
+    [CustomField21] nvarchar(255) NULL, [CustomField22] nvarchar(255) NULL, [CustomField23] nvarchar(255) NULL, [CustomField24] nvarchar(255) NULL, [CustomField25] nvarchar(255) NULL,
+    [CustomField26] nvarchar(255) NULL, [CustomField27] nvarchar(255) NULL, [CustomField28] nvarchar(255) NULL, [CustomField29] nvarchar(255) NULL, [CustomField30] nvarchar(255) NULL,
+    [CustomField31] nvarchar(255) NULL, [CustomField32] nvarchar(255) NULL, [CustomField33] nvarchar(255) NULL, [CustomField34] nvarchar(255) NULL, [CustomField35] nvarchar(255) NULL,
+    [CustomField36] nvarchar(255) NULL, [CustomField37] nvarchar(255) NULL, [CustomField38] nvarchar(255) NULL, [CustomField39] nvarchar(255) NULL, [CustomField40] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [ProductCustomField] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NOT NULL,
+    [CustomField1] nvarchar(255) NULL, [CustomField2] nvarchar(255) NULL, [CustomField3] nvarchar(255) NULL, [CustomField4] nvarchar(255) NULL, [CustomField5] nvarchar(255) NULL,
+    [CustomField6] nvarchar(255) NULL, [CustomField7] nvarchar(255) NULL, [CustomField8] nvarchar(255) NULL, [CustomField9] nvarchar(255) NULL, [CustomField10] nvarchar(255) NULL,
+    [CustomField11] nvarchar(255) NULL, [CustomField12] nvarchar(255) NULL, [CustomField13] nvarchar(255) NULL, [CustomField14] nvarchar(255) NULL, [CustomField15] nvarchar(255) NULL,
+    [CustomField16] nvarchar(255) NULL, [CustomField17] nvarchar(255) NULL, [CustomField18] nvarchar(255) NULL, [CustomField19] nvarchar(255) NULL, [CustomField20] nvarchar(255) NULL,
+    [CustomField21] nvarchar(255) NULL, [CustomField22] nvarchar(255) NULL, [CustomField23] nvarchar(255) NULL, [CustomField24] nvarchar(255) NULL, [CustomField25] nvarchar(255) NULL,
+    [CustomField26] nvarchar(255) NULL, [CustomField27] nvarchar(255) NULL, [CustomField28] nvarchar(255) NULL, [CustomField29] nvarchar(255) NULL, [CustomField30] nvarchar(255) NULL,
+    [CustomField31] nvarchar(255) NULL, [CustomField32] nvarchar(255) NULL, [CustomField33] nvarchar(255) NULL, [CustomField34] nvarchar(255) NULL, [CustomField35] nvarchar(255) NULL,
+    [CustomField36] nvarchar(255) NULL, [CustomField37] nvarchar(255) NULL, [CustomField38] nvarchar(255) NULL, [CustomField39] nvarchar(255) NULL, [CustomField40] nvarchar(255) NULL
+)
+GO
+
+-- ---------------------------------------------------------------- Server sessions and queue (003_TalleRel, 004 clsServerQueue)
+
+CREATE TABLE [ServerQueue] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ReferenceTypeEnum] int NOT NULL DEFAULT 0,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [ActionEnum] int NOT NULL DEFAULT 0,
+    [LogWhen] datetime NULL,
+    [NumberAttempts] int NOT NULL DEFAULT 0,
+    [SuspendedFlag] int NOT NULL DEFAULT 0,
+    [CurrentlyProcessing] int NOT NULL DEFAULT 0,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [PrinterAreaID] bigint NOT NULL DEFAULT 0,
+    [LastError] nvarchar(max) NULL
+)
+GO
 
 CREATE TABLE [LoggedInUser] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
@@ -437,6 +712,16 @@ GO
 
 CREATE TABLE [RecordLock] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [RefTypeID] bigint NOT NULL DEFAULT 0,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [ReferenceDate] datetime NULL,
+    [ReferenceID_2] bigint NOT NULL DEFAULT 0,
+    [ReferenceID_3] bigint NOT NULL DEFAULT 0,
+    [ReferenceID_4] bigint NOT NULL DEFAULT 0,
+    [ReferenceID_5] bigint NOT NULL DEFAULT 0,
+    [ReferenceCode] nvarchar(100) NULL,
+    [WhenSet] datetime NULL,
+    [UserID] bigint NOT NULL DEFAULT 0,
     [SessionName] nvarchar(100) NULL,
     [IsDisconnected] int NOT NULL DEFAULT 0,
     [DisconnectedDate] datetime NULL

@@ -57,7 +57,7 @@ Partial Public Class clsBatchCard
                 'return false: no FMWorkCentre or SPANNING relationship exists for the Sub-Formula
                 Dim typFormula As New clsFormula
                 Dim sFormulaCode As String = ""
-                typFormula.GetDetails(typFormulaLine.OtherFormulaID, sFormulaCode, "", "", "", eSearchField.Formula_ID, typConnection.chlHandler)
+                typFormula.GetDetails(typFormulaLine.OtherFormulaID, sFormulaCode, "", "", "", eSearchField.ID, typConnection.chlHandler)
                 typConnection.chlHandler.MLMsg_Handler("clsBatchCard_4", MsgBoxStyle.Exclamation, sFormulaCode)
                 Return False
             Else

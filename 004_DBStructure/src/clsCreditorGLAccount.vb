@@ -51,10 +51,9 @@ End Function
 Public Shared Function Populate_CreditorGLAccount(ByVal dtsDataset As DataSet, ByVal typConnection As IConnectionVars, Optional ByVal lRow As Long = 0) As cls_CreditorGLAccount
     Dim typCreditorGLAccount As New cls_CreditorGLAccount
     Try
-        ' The True result is the one that reads rows, and IsExist_Creditor_ML treats it the same
-        ' way. Any other non-error result leaves the object at its defaults with no report.
+        ' An empty dataset leaves the object at its defaults with no report.
         Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
-            Case TrueFalseErrorType.True
+            Case TrueFalseErrorType.False
                 With dtsDataset.Tables(0).Rows(lRow)
                     typCreditorGLAccount.ID = .Item("ID")
                     typCreditorGLAccount.CreditorID = .Item("CreditorID")

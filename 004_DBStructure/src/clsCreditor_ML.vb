@@ -161,8 +161,7 @@ End Function
 ''' Returns true if the Creditor_ML exists
 ''' </summary>
 Public Shared Function IsExist_Creditor_ML(ByVal lCreditorID As Long, ByVal iLanguageID As Integer, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars) As Boolean
-    ' False means either no row or a failed query, and only the failure is reported. The True
-    ' result of DatasetIsEmpty is taken to mean the row was found.
+    ' False means either no row or a failed query, and only the failure is reported.
     Try
         Dim strSQL As String = ""
         strSQL = GetSQL_Creditor_ML(" WHERE [CreditorID] = " & lCreditorID & " AND [LanguageID] = " & iLanguageID, typConnection)
@@ -171,9 +170,9 @@ Public Shared Function IsExist_Creditor_ML(ByVal lCreditorID As Long, ByVal iLan
             Case TrueFalseErrorType.Error
                 typConnection.chlHandler.Err_Handler(GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
                 Return False
-            Case TrueFalseErrorType.True
-                Return True
             Case TrueFalseErrorType.False
+                Return True
+            Case TrueFalseErrorType.True
                 Return False
             Case Else
         End Select

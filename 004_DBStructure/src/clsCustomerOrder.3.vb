@@ -195,8 +195,8 @@ Partial Public Class clsCustomerOrder
             newStockOrder.ETADate = typCustomerOrder.DeliveryDate
             newStockOrder.Reference = typCustomerOrder.Reference
             newStockOrder.CustomerReference = typCustomerOrder.Reference
-            newStockOrder.StatusID = clsParamVar.GetID(typConnection, "STOCK_ORDER_STATUS", Enum_StockOrderPhysicalStatus.OrderConfirmed, ReturnTypes.ID, False)
-            newStockOrder.FinancialStatusID = clsParamVar.GetID(typConnection, "STOCK_ORDER_FIN_STATUS", Enum_StockOrderFinancialStatus.Open, ReturnTypes.ID, False)
+            newStockOrder.StatusID = clsParamVar.GetID(typConnection, "STOCK_ORDER_STATUS", StockOrderStatus.Entered, ReturnTypes.ID, False)
+            newStockOrder.FinancialStatusID = clsParamVar.GetID(typConnection, "STOCK_ORDER_FIN_STATUS", eStockOrderFinStatus.Entered, ReturnTypes.ID, False)
             newStockOrder.IsTransfer = LANTAVIA.Enums.YesNoType.Yes
             newStockOrder.Principal = typCustomerOrder.Principal
             newStockOrder.Customer = typCustomerOrder.Principal.Customer

@@ -230,7 +230,7 @@ Partial Public Class clsCustomerOrder
             If bResult And bClearCustomerOrderShippingDetails Then
                 strSQL = " DELETE FROM OrderShipmentDetail "
                 strSQL = strSQL & " WHERE ReferenceID = " & typCustomerOrder.ID
-                strSQL = strSQL & " AND ReferenceTypeID = " & EnumObjectType.CustomerOrder
+                strSQL = strSQL & " AND ReferenceTypeID = " & LANTAVIA.Enums.ReferenceType.eCustomerOrder
 
                 strSQL = strSQL & " UPDATE CustomerOrder  "
                 strSQL = strSQL & " SET SubcontractorID = 0 "

@@ -20,7 +20,7 @@ Partial Public Class clsCustomerOrder
 
       Dim sSQL As String = ""
 
-      sSQL = "DELETE FROM WMS_ProductBatch WHERE DocumentType = " & CLng(LANTAVIA.Enums.eWMS_DocumentType.CustomerOrder) & " AND DocumentID = " & typCustomerOrder.ID
+      sSQL = "DELETE FROM WMS_ProductBatch WHERE DocumentType = " & CLng(eWMS_DocumentType.CustomerOrder) & " AND DocumentID = " & typCustomerOrder.ID
 
       ' This runs through ExecTransaction but opens and commits no transaction itself. If an
       ' exception is caught, the function returns False.

@@ -943,7 +943,7 @@ Public Class clsCustomerOrderBatchDetail
 
                     ' The database AvailQty depends only on the bin, batch or grade of the line,
                     ' so the value from the first row of the group stands for the whole group.
-                    decAvailQty = gcmlFunction.GetValue(dtrLine("AvailQty").ToString, ValueFormatEnum.Format6)
+                    decAvailQty = gcmlFunction.GetValue(dtrLine("AvailQty").ToString, 6)
 
                     For Each dtrBatchBin As DataRowView In dtvBatchBins
                         ' OrigSOHQuantity is the larger of SOHQtyShipped and SOHQtyOrdered, the

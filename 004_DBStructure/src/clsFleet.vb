@@ -1145,7 +1145,7 @@ Public Class clsFleet
             sSQL &= "           FROM TMS_FuelTransaction " & vbNewLine
             ' The fuel-fill reading type ID is looked up from the ODOMETER_READ_TYPE parameter
             ' while the SQL is built and is embedded as a literal.
-            sSQL &= "           INNER JOIN TMS_OdometerReading ON TMS_OdometerReading.ReferenceID = TMS_FuelTransaction.ID AND TMS_OdometerReading.TypeID = " & DBStructure.clsParamVar.GetID(typConnection, "ODOMETER_READ_TYPE", eOdoRead.FuelFill, LANTAVIA.Enums.ReturnTypes.ID, False) & vbNewLine
+            sSQL &= "           INNER JOIN TMS_OdometerReading ON TMS_OdometerReading.ReferenceID = TMS_FuelTransaction.ID AND TMS_OdometerReading.TypeID = " & DBStructure.clsParamVar.GetID(typConnection, "ODOMETER_READ_TYPE", eOdomReadingType.FuelTransaction, LANTAVIA.Enums.ReturnTypes.ID, False) & vbNewLine
             sSQL &= "           WHERE TMS_FuelTransaction.FleetID = " & lFleetID & " AND Litres <> 0 " & vbNewLine
             sSQL &= "           ORDER BY TransDate DESC " & vbNewLine
             sSQL &= "        ) AS Lines ON Lines.FleetID = Fleet.ID " & vbNewLine

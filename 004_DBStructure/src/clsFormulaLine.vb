@@ -557,7 +557,7 @@ ExitProcedure:
                     ' The formula code is copied into every row, so lines merged from several
                     ' formulas show which one they came from.
                     If (bIsAddedFormula = True) Then
-                        typForm.GetDetails(lFormulaID, _strFormulaCode, "", "", "", AdvancedTextBox.eSearchField.Code, typConnection.chlHandler)
+                        typForm.GetDetails(lFormulaID, _strFormulaCode, "", "", "", AdvancedTextBox.eSearchField.ID, typConnection.chlHandler)
                         For Ctr = 0 To dsResults.Tables(0).Rows.Count - 1
                             dsResults.Tables(0).Rows(Ctr).Item("FormulaCode") = _strFormulaCode
                         Next

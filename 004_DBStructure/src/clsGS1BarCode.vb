@@ -71,7 +71,7 @@ Public Class clsGS1Barcode
                             sValue = sBarcode.Substring(sPrefix.Length, length)
                             sBarcode = sBarcode.Substring(sPrefix.Length + length)
                         Else
-                            Dim sVar As String() = sBarcode.Substring(sPrefix.Length).Split(ControlChars.Esc)
+                            Dim sVar As String() = sBarcode.Substring(sPrefix.Length).Split(ChrW(27))
                             sValue = ""
                             If sVar.Length > 0 Then
                                 sValue = sVar(0)

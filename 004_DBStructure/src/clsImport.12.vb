@@ -281,6 +281,79 @@ Partial Public Class clsImport
         End Try
     End Function
 
+    ''' <summary>
+    ''' The product's stock unit as an alternate unit of measure (conversion 1) carrying the
+    ''' imported unit cost price (ProdUOMCostPrice, else the product's cost price) and unit
+    ''' description (ProdUOMDescription), its list price dated dtServerDate. A product without a
+    ''' stock unit, or whose list already holds that unit, is left as it is.
+    ''' </summary>
+    Private Sub ProcessAllProductUnitsOfMeasure(ByVal typProduct As cls_Product, ByVal dvRowView As DataRowView, ByVal dtServerDate As Date)
+        Try
+            If typProduct.SOH_UOMID <= 0 Then Exit Sub
+            Dim lstUOMs As New List(Of cls_ProdAltUOM)
+            If typProduct.AlternateUnitOfMeasures IsNot Nothing Then lstUOMs.AddRange(typProduct.AlternateUnitOfMeasures)
+            If lstUOMs.Any(Function(x) x.UOMID = typProduct.SOH_UOMID) Then Exit Sub
+
+            Dim oCostPrice As Object = 0.0
+            Dim oDescription As Object = ""
+            If Not SetValueToDatabaseField(oCostPrice, dvRowView.Row, enumImportTemplateColumnType.ProdUOMCostPrice, False) Then oCostPrice = CDbl(typProduct.CostPrice)
+            SetValueToDatabaseField(oDescription, dvRowView.Row, enumImportTemplateColumnType.ProdUOMDescription, False)
+
+            lstUOMs.Add(New cls_ProdAltUOM With {
+                .ProductID = typProduct.ID,
+                .PrincipalID = typProduct.PrincipalID,
+                .UOMID = typProduct.SOH_UOMID,
+                .ConversionQty = 1,
+                .CostPrice = CDbl(oCostPrice),
+                .Description = CStr(oDescription),
+                .ListPriceDate = dtServerDate,
+                .Saleable = YesNoType.Yes})
+            typProduct.AlternateUnitOfMeasures = lstUOMs.ToArray
+        Catch ex As Exception
+            _typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Saves the products WriteProductDataToClass built (ImportedClass): a product whose code was
+    ''' matched (ID > 0) is updated, a new one inserted, all in one transaction. An empty list or a
+    ''' cancelled confirmation saves nothing and returns False.
+    ''' </summary>
+    Private Function WriteProductDataToDB(ByVal bSuppressConfirmationMessage As Boolean) As Boolean
+        Dim bReturn As Boolean = False
+        Try
+            Dim lstProducts As List(Of cls_Product) = TryCast(Me.ImportedClass, List(Of cls_Product))
+            If lstProducts Is Nothing OrElse lstProducts.Count = 0 Then Return False
+            If Not bSuppressConfirmationMessage Then
+                If _typConnection.chlHandler.Msg_Handler(lstProducts.Count & " products will be saved.", MsgBoxStyle.Question Or MsgBoxStyle.OkCancel) = MsgBoxResult.Cancel Then Return False
+            End If
+            If Not _typConnection.dbcConnector.BeginTransaction() Then Return False
+            ProgressReset(lstProducts.Count)
+            bReturn = True
+            For Each typProduct As cls_Product In lstProducts
+                Dim sSQL As String
+                If typProduct.ID > 0 Then
+                    sSQL = clsProduct.GetSQL_Update_Product(typProduct, "", _typConnection)
+                Else
+                    sSQL = clsProduct.GetSQL_Insert_Product(typProduct, "", False, _typConnection, "")
+                End If
+                bReturn = sSQL <> "" AndAlso _typConnection.dbcConnector.ExecTransaction(sSQL)
+                If Not bReturn Then Exit For
+                ProgressIncrement()
+            Next
+            If bReturn Then bReturn = _typConnection.dbcConnector.CommitTransaction()
+            If Not bReturn Then
+                _typConnection.dbcConnector.RollbackTransaction()
+                _typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, _typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+            End If
+        Catch ex As Exception
+            _typConnection.dbcConnector.RollbackTransaction()
+            _typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            bReturn = False
+        End Try
+        Return bReturn
+    End Function
+
 #End Region
 
 #End Region

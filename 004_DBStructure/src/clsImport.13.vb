@@ -120,6 +120,11 @@ Partial Public Class clsImport
         Public InternalNotes As String 'Maps internally to the current application version
 
         Public Type As enumImportTemplateColumnType
+        ''' <summary>
+        ''' The column type whose value narrows this column's search (e.g. the customer of a
+        ''' branch); Unknown when none. Numfield3 of the column type's row.
+        ''' </summary>
+        Public SpecialFilterType As enumImportTemplateColumnType
 
         Public WorkingFieldName As String
         Public WorkingFieldType As enumDataType
@@ -276,6 +281,17 @@ Partial Public Class clsImport
                 Implements ICloneable
                 Public PricingCodeID As Long
                 Public RestrictiveFilter As String = ""
+                ''' <summary>
+                ''' The link's value also feeds the next pricing-code block (Flagfield1 of the
+                ''' link's row).
+                ''' </summary>
+                Public bOutToNextPCVarsBlock As Boolean
+                ''' <summary>True when the link names a pricing code.</summary>
+                Public ReadOnly Property ExtraChargeUsed As Boolean
+                    Get
+                        Return PricingCodeID > 0
+                    End Get
+                End Property
                 Private Enum CalcSymbol
                     LessThan
                     GreaterThan

@@ -159,6 +159,7 @@ Partial Public Class clsImport
                             .CanBeCreated = (_dtvColumnType.Item(0)("Flagfield1") = 1) 'with flag also!
                             .InternalNotes = _dtvColumnType.Item(0)("Textfield4") ' Internal Notes on Which tables are hit by this lookup only (AKA warning)
                             .Type = _dtvColumnType.Item(0)("Numfield1") '= enum of ID
+                            .SpecialFilterType = CType(CInt(Val(_dtvColumnType.Item(0)("Numfield3").ToString)), enumImportTemplateColumnType)
                             .WorkingFieldName = _dtvColumnType.Item(0)("Textfield3").ToString 'there is a default value storing here only!
                             .LookupQuery = _dtvColumnType.Item(0)("Textfield5").ToString
 
@@ -224,6 +225,7 @@ Partial Public Class clsImport
                         End If
                         Dim typExtraCharge As TemplateMap.PricingLinks.ExtraCharge = New TemplateMap.PricingLinks.ExtraCharge(iLinkID)
                         typExtraCharge.RestrictiveFilter = oPricingRow("Textfield2").ToString
+                        typExtraCharge.bOutToNextPCVarsBlock = (Val(oPricingRow("Flagfield1").ToString) = 1)
                         typTemplateMap.Pricing.ExtraChargeLinks.Add(typExtraCharge)
                     End If
                 Next

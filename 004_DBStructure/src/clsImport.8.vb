@@ -174,6 +174,46 @@ Partial Public Class clsImport
     End Function
 
     ''' <summary>
+    ''' Adds the parsed working columns that ProcessCreditorInvoiceImportData writes into and
+    ''' WriteCreditorInvoiceToClass reads, so this must run first; the other file columns (Due
+    ''' Date, Gross, Nett, Tax, Discount, Location, Account No, Tax Code, BAS Category ...) are
+    ''' optional.
+    ''' </summary>
+    Private Function PrepareCreditorInvoiceColumns() As Boolean
+        Dim bReturn As Boolean = False
+        Try
+            _dtImportedData.Columns.Add(New DataColumn("_CreditorID_", GetType(System.Int64)))
+            _dtImportedData.Columns.Add(New DataColumn("_InvoiceDate_", GetType(System.DateTime)))
+            _dtImportedData.Columns.Add(New DataColumn("_DueDate_", GetType(System.DateTime)))
+            _dtImportedData.Columns.Add(New DataColumn("_BASCategoryID_", GetType(System.Int64)))
+            _dtImportedData.Columns.Add(New DataColumn("_Gross_", GetType(System.Decimal)))
+            _dtImportedData.Columns.Add(New DataColumn("_Nett_", GetType(System.Decimal)))
+            _dtImportedData.Columns.Add(New DataColumn("_Tax_", GetType(System.Decimal)))
+            _dtImportedData.Columns.Add(New DataColumn("_Discount_", GetType(System.Decimal)))
+            _dtImportedData.Columns.Add(New DataColumn("_GLLocationID_", GetType(System.Int64)))
+            _dtImportedData.Columns.Add(New DataColumn("_GLAccountID_", GetType(System.Int64)))
+            _dtImportedData.Columns.Add(New DataColumn("_AccountName_", GetType(System.String)))
+            _dtImportedData.Columns.Add(New DataColumn("_LineInclTaxAmt_", GetType(System.Decimal)))
+            _dtImportedData.Columns.Add(New DataColumn("_TaxCodeID_", GetType(System.Int64)))
+            _dtImportedData.Columns.Add(New DataColumn("_TaxPerc_", GetType(System.Decimal)))
+            _dtImportedData.Columns.Add(New DataColumn("_LineAmount_", GetType(System.Decimal)))
+
+            For Each sColumn As String In {"_CreditorID_", "_InvoiceDate_", "_DueDate_", "_BASCategoryID_", "_Gross_", "_Nett_", "_Tax_", "_Discount_",
+                                           "_GLLocationID_", "_GLAccountID_", "_AccountName_", "_LineInclTaxAmt_", "_TaxCodeID_", "_TaxPerc_", "_LineAmount_"}
+                _lstWorkingColumns.Add(sColumn)
+            Next
+
+            _lstEssentialColumns.Add("CR Code")
+            _lstEssentialColumns.Add("Invoice No")
+            _lstEssentialColumns.Add("Invoice Date")
+            bReturn = True
+        Catch ex As Exception
+            _typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return bReturn
+    End Function
+
+    ''' <summary>
     ''' Parses and checks each fuel row and stores the vehicle and GL ids, logging every problem in
     ''' the error column. Returns True only when no row has a problem and at least one row is valid,
     ''' so an empty table gives False.

@@ -500,6 +500,40 @@ Partial Public Class clsImport
     End Function
 
     ''' <summary>
+    ''' Job report and fuel entry rows: each given value of a mapped column of one of the column
+    ''' types must have found its record (a working field that is still empty or 0 gets a "not
+    ''' found" note).
+    ''' </summary>
+    Private Sub CheckColumnsFound(ByVal drRow As DataRow, ByVal ParamArray eColumnTypes() As enumImportTemplateColumnType)
+        Try
+            For Each typMap As TemplateMap In _lstInFields.Where(Function(x) x.MapMatrix IsNot Nothing AndAlso x.MapMatrix.ColumnType IsNot Nothing).Select(Function(x) x.MapMatrix).ToList
+                If Not eColumnTypes.Contains(typMap.ColumnType.Type) Then Continue For
+                Dim sWorkingField As String = typMap.ColumnType.WorkingFieldName
+                If sWorkingField = "" OrElse Not drRow.Table.Columns.Contains(sWorkingField) Then Continue For
+                If drRow(typMap.InColumnName).ToString.Trim = "" Then Continue For
+                Dim sWorkingValue As String = drRow(sWorkingField).ToString.Trim
+                If sWorkingValue = "" OrElse sWorkingValue = "0" Then
+                    AppendErrorDescColumn(drRow, typMap.Description & " '" & drRow(typMap.InColumnName).ToString & "' not found")
+                End If
+            Next
+        Catch ex As Exception
+            _typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+    End Sub
+
+    Private Sub CheckUnitsOfMeasure(ByVal drRow As DataRow)
+        CheckColumnsFound(drRow, enumImportTemplateColumnType.UnitOfMeasureCode, enumImportTemplateColumnType.UnitOfMeasureDesc, enumImportTemplateColumnType.UnitOfMeasureTypeCode)
+    End Sub
+
+    Private Sub CheckScanTypes(ByVal drRow As DataRow)
+        CheckColumnsFound(drRow, enumImportTemplateColumnType.ProdScanType_In, enumImportTemplateColumnType.ProdScanType_Mvt, enumImportTemplateColumnType.ProdScanType_Count, enumImportTemplateColumnType.ProdScanType_Out)
+    End Sub
+
+    Private Sub CheckShortDesc(ByVal drRow As DataRow)
+        CheckColumnsFound(drRow, enumImportTemplateColumnType.UnitOfMeasureShortDesc)
+    End Sub
+
+    ''' <summary>
     ''' Adds a "not matched" note only when no direct lookup was searched and the value is not
     ''' blank.
     ''' </summary>

@@ -428,7 +428,7 @@ Public Class clsPickFaceReplenishment
                                                             ByVal iPriorityOption As Integer) As cls_StockMovement
         Dim typStockMovement As New cls_StockMovement
         typStockMovement.ID = 0
-        typStockMovement.StockMovementType = StockMovementType.Replenishment
+        typStockMovement.StockMovementType = e_StockMovementType.Replenishment
         typStockMovement.StockMovementDate = Date.Now
         typStockMovement.PrincipalID = lPrincipalID
         typStockMovement.FromWarehouseID = lFromWarehouseID

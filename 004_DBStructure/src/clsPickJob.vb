@@ -607,7 +607,7 @@ Public Class clsPickJob
 
             ' The lock type is read from the Delivery submodule parameter. The lock is checked
             ' on the job, not on the pick.
-            lRecordLockType = CType(_prmParam.GetParamID("RECORD_LOCK_TYPE", SearchParam_Types.eSubModule, CStr(SubModuleTypes.eDelivery), SearchParam_SortByTypes.eSubModule), Long)
+            lRecordLockType = CType(_prmParam.GetParamID("RECORD_LOCK_TYPE", SearchParam_Types.eSubModule, CStr(eRecordLockType.ManufactureJob), SearchParam_SortByTypes.eSubModule), Long)
             typPickJob = GetMFG_PickJob(lPickJobID)
 
             'Pick Job ID must be greater than 0 
@@ -790,7 +790,7 @@ Public Class clsPickJob
 
 
             'Check that job is not locked
-            Dim lRecordLockType As Long = CType(_prmParam.GetParamID("RECORD_LOCK_TYPE", SearchParam_Types.eSubModule, CStr(SubModuleTypes.eDelivery), SearchParam_SortByTypes.eSubModule), Long)
+            Dim lRecordLockType As Long = CType(_prmParam.GetParamID("RECORD_LOCK_TYPE", SearchParam_Types.eSubModule, CStr(eRecordLockType.ManufactureJob), SearchParam_SortByTypes.eSubModule), Long)
             ' Any result other than False, including an error, counts as locked.
             If clsRecordLock.CheckLock(lRecordLockType, typPickJob.JobID, False, typConnection, sUserLock, sComputerLock, 0) <> TrueFalseErrorType.False Then
                 _chlHandler.MLMsg_Handler("stdRecordLocked", MsgBoxStyle.Exclamation, sUserLock)

@@ -67,7 +67,7 @@ Public Class clsProductSales
             ' These IDs are looked up in Param when the query runs. If no row matches, the
             ' variable stays NULL and no invoice matches.
             strSQL &= " SET @SalesOrderRunType = (SELECT ID FROM Param WHERE Param = 'INVOICE_RUN_TYPE' AND NumField1 = " & eInvoiceRunType.SalesOrder & ") "
-            strSQL &= " SET @CancelInvStatusID = (SELECT ID FROM Param WHERE Param = 'INVOICE_STATUS' AND NumField1 = " & LANTAVIA.Enums.EnumFMSInvoiceHeaderStatus.Cancelled & ") "
+            strSQL &= " SET @CancelInvStatusID = (SELECT ID FROM Param WHERE Param = 'INVOICE_STATUS' AND NumField1 = " & eInvoiceStatus.Cancelled & ") "
 
             strSQL &= " SELECT "
             strSQL &= "   SOL.ProductID "

@@ -65,7 +65,7 @@ Public Class clsProductWarehouseBatch
             Dim typTransaction As New cls_WMS_StockTransaction
             ' If the lookup gives a negative type, type 1 is used instead, so the criteria always
             ' contain a number.
-            Dim iTransactionType As Integer = clsStockTransaction.GetSerialBatchTransactionType(Enums.TXN_KEY.TXN_KEY_INTERNAL_ADJ)
+            Dim iTransactionType As Integer = clsStockTransaction.GetSerialBatchTransactionType(StockTransType.STOCKADJUST)
             If iTransactionType < 0 Then iTransactionType = 1
             sCriteria = " WHERE ProductID = " & lProductID
             sCriteria &= " AND Serial_Batch = " & typConnection.dbcConnector.Str2SQL(sSerial_Batch)

@@ -22,9 +22,9 @@ Public Class clsPromptPaymentLine
 					'  Database Error occured
 				typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
 					
-				Case TrueFalseErrorType.False
-					'  No records found
 				Case TrueFalseErrorType.True
+					'  No records found
+				Case TrueFalseErrorType.False
 					
 					drRow = dtsDataset.Tables(0).Rows(lRow)
 					

@@ -45,7 +45,7 @@ Partial Public Class clsPurchaseOrder
             ' Cached for the life of the process. 0 means not looked up yet, so a lookup that
             ' returns 0 is repeated on every call.
             If _lSundryTypeID = 0 Then
-                _lSundryTypeID = typConnection.prmParameters.GetParamID("PURCHASE_ORDER_TYPE", SearchParam_Types.ParamType, CStr(enumParamType.SundryType), SearchParam_SortByTypes.None)
+                _lSundryTypeID = typConnection.prmParameters.GetParamID("PURCHASE_ORDER_TYPE", SearchParam_Types.ParamType, CStr(ePurchaseOrderType.SundryOrder), SearchParam_SortByTypes.None)
             End If
 
             'If it's a sundry GRN, don't carry out the cancelling transactions.
@@ -245,7 +245,7 @@ Partial Public Class clsPurchaseOrder
 
             ' Transfer orders also get their stock transfer adjustments, but only when everything
             ' before succeeded.
-            If bSuccess And typPurchaseOrder.OrderTypeID = clsParamVar.GetID(typConnection, "PURCHASE_ORDER_TYPE", enumParamType.TransferType, ReturnTypes.ID, False) Then
+            If bSuccess And typPurchaseOrder.OrderTypeID = clsParamVar.GetID(typConnection, "PURCHASE_ORDER_TYPE", ePurchaseOrderType.StockTransfer, ReturnTypes.ID, False) Then
                 bSuccess = clsPurchaseOrderLine.CreateStockTransferAdjustTransactions(typPurchaseOrder, typConnection, False, True)
             End If
 
@@ -368,7 +368,7 @@ Partial Public Class clsPurchaseOrder
             ' costs are used and the discount columns are 0.
             If _typPODefaults.GetValue_DefaultValue("IMPORT_DISCOUNT") = clsYesNoVar.Yes(typConnection) Then
                 'Use the Qty if PO is already received or the qtyOrdered if not
-                sQty = "CASE WHEN PO_Status.NumField1 = " & CInt(enumModuleStatusType.Processed) & " THEN POL.QtyReceived ELSE POL.QtyOrdered END"
+                sQty = "CASE WHEN PO_Status.NumField1 = " & CInt(ePurchaseOrderStatus.Receipted) & " THEN POL.QtyReceived ELSE POL.QtyOrdered END"
                 ' PreDiscountTax is qty times UnitCost times the tax rate over 100, plus
                 ' DiscountAmount, minus Tax. For example, qty 10, cost 5, rate 15, discount 2 and
                 ' tax 6 give 7.5 + 2 - 6 = 3.5.
@@ -469,7 +469,7 @@ Partial Public Class clsPurchaseOrder
             Dim sQty As String
             If _typPODefaults.GetValue_DefaultValue("IMPORT_DISCOUNT") = clsYesNoVar.Yes(typConnection) Then
                 'Use the Qty if PO is already received or the qtyOrdered if not
-                sQty = "CASE WHEN PO_Status.NumField1 = " & CInt(enumModuleStatusType.Processed) & " THEN PurchaseOrderLine.QtyReceived ELSE PurchaseOrderLine.QtyOrdered END"
+                sQty = "CASE WHEN PO_Status.NumField1 = " & CInt(ePurchaseOrderStatus.Receipted) & " THEN PurchaseOrderLine.QtyReceived ELSE PurchaseOrderLine.QtyOrdered END"
                 ' Unlike the single-order overload, PreDiscountTax here uses LocalUnitCost and
                 ' does not add DiscountAmount or subtract Tax. For example, qty 10, local cost 5
                 ' and rate 15 give 7.5.

@@ -1343,7 +1343,7 @@ Public Class clsPutAway
             If bUseStorageType = True Then
                 ' When storage types are in use, products stored on pallets get no bin suggestions
                 ' here.
-                If clsProductWarehouse.GetWMS_ProdWH(lWarehouseID, lPrincipalID, lProductID, typConnection).BinStorageType = e_BinStorageType.Pallet Then
+                If clsProductWarehouse.GetWMS_ProdWH(lWarehouseID, lPrincipalID, lProductID, typConnection).BinStorageType = BinStorageType.Pallet Then
                     Return
                 End If
             End If

@@ -117,7 +117,7 @@ Partial Public Class clsSalesOrder
             If typRelatedPurchaseOrder IsNot Nothing AndAlso typRelatedPurchaseOrder.ID > 0 Then
                 ' The purchase order checks apply only once its goods have been received.
                 If clsParamVar.GetEnum(typConnection, "PURCHASE_ORDER_STATUS", typRelatedPurchaseOrder.StatusID, LANTAVIA.Enums.ReturnTypes.NumField1, False) =
-                        eOrderStatus.GOODS_RECEIVED Then
+                        ePurchaseOrderStatus.Receipted Then
                     'the purchase order has been recieved
                     Dim strContext As String = ""
                     Dim strWHCode As String = ""

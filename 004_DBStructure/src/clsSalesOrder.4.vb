@@ -182,7 +182,7 @@ Partial Public Class clsSalesOrder
 
             ' The value is read only while the cached value is 0. A lookup that yields 0 is
             ' therefore tried again on the next call.
-            If _lLockTypeID = 0 Then _lLockTypeID = Val(typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", SearchParam_Types.Numeric, eWMSParam_Numeric.OrderLock, SearchParam_SortByTypes.FixedValue).ToString)
+            If _lLockTypeID = 0 Then _lLockTypeID = Val(typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", SearchParam_Types.Numeric, eRecordLockType.SalesOrder, SearchParam_SortByTypes.FixedValue).ToString)
             Dim typRecordLock As cls_RecordLock = clsRecordLock.Populate(_lLockTypeID, lSalesOrderID, typConnection, "")
 
             'Check if sales order is currently locked.

@@ -3,7 +3,8 @@ Imports LANTAVIA.Enums
 Imports LANTAVIA.Interfaces
 
 ''' <summary>
-''' The extra charges of a sales order ([SalesOrderExtraCharge]): read into the order's
+''' The extra charges of a sales order ([SalesOrderExtraCharge], a quote's in sTable
+''' [SalesOrderExtraCharge_Quote]): read into the order's
 ''' SalesOrderExtraCharges and saved back with it (delete and re-insert), as
 ''' clsCustomerOrderExtraCharges does for customer orders.
 ''' </summary>
@@ -13,11 +14,11 @@ Public Class clsSalesOrderExtraCharge
     ''' The order's charge rows (with the charge's code and description as ChargeCode /
     ''' ChargeDesc), also loaded into the order's SalesOrderExtraCharges. Nothing on an exception.
     ''' </summary>
-    Public Shared Function GetSalesOrderExtraCharges(ByVal typSalesOrder As cls_SalesOrder, ByVal typConnection As IConnectionVars) As DataSet
+    Public Shared Function GetSalesOrderExtraCharges(ByVal typSalesOrder As cls_SalesOrder, ByVal typConnection As IConnectionVars, Optional ByVal sTable As String = "SalesOrderExtraCharge") As DataSet
         Try
-            Dim sSQL As String = " SELECT [SalesOrderExtraCharge].*, [ChargeParam].[Code] AS [ChargeCode], [ChargeParam].[Description] AS [ChargeDesc] " &
-                                 " FROM [SalesOrderExtraCharge] LEFT JOIN [Param] AS [ChargeParam] ON [ChargeParam].[ID] = [SalesOrderExtraCharge].[ChargeID] " &
-                                 " WHERE [SalesOrderExtraCharge].[SalesOrderID] = " & typSalesOrder.ID & " ORDER BY [SalesOrderExtraCharge].[ID] "
+            Dim sSQL As String = " SELECT [" & sTable & "].*, [ChargeParam].[Code] AS [ChargeCode], [ChargeParam].[Description] AS [ChargeDesc] " &
+                                 " FROM [" & sTable & "] LEFT JOIN [Param] AS [ChargeParam] ON [ChargeParam].[ID] = [" & sTable & "].[ChargeID] " &
+                                 " WHERE [" & sTable & "].[SalesOrderID] = " & typSalesOrder.ID & " ORDER BY [" & sTable & "].[ID] "
             Dim dtsCharges As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
             PopulateSalesOrderExtraCharges(dtsCharges, typSalesOrder, typConnection)
             Return dtsCharges
@@ -58,13 +59,13 @@ Public Class clsSalesOrderExtraCharge
     ''' Deletes the order's stored charges and inserts those it holds now (each column a stored
     ''' member of the charge), in the caller's open transaction. False on the first failure.
     ''' </summary>
-    Public Shared Function SaveSalesOrderExtraCharges(ByVal typSalesOrder As cls_SalesOrder, ByVal typConnection As IConnectionVars) As Boolean
+    Public Shared Function SaveSalesOrderExtraCharges(ByVal typSalesOrder As cls_SalesOrder, ByVal typConnection As IConnectionVars, Optional ByVal sTable As String = "SalesOrderExtraCharge") As Boolean
         Dim bSuccess As Boolean = False
         Try
-            bSuccess = typConnection.dbcConnector.ExecTransaction("DELETE FROM SalesOrderExtraCharge WHERE SalesOrderID = " & typSalesOrder.ID)
+            bSuccess = typConnection.dbcConnector.ExecTransaction("DELETE FROM [" & sTable & "] WHERE SalesOrderID = " & typSalesOrder.ID)
             If Not bSuccess OrElse typSalesOrder.SalesOrderExtraCharges Is Nothing Then Return bSuccess
             For Each typCharge As cls_SalesOrderExtraCharge In typSalesOrder.SalesOrderExtraCharges
-                bSuccess = (clsCustomerOrderLine.SaveMembers(typCharge, "SalesOrderExtraCharge", 0, New Dictionary(Of String, Object) From {{"SalesOrderID", typSalesOrder.ID}}, typConnection) > 0)
+                bSuccess = (clsCustomerOrderLine.SaveMembers(typCharge, sTable, 0, New Dictionary(Of String, Object) From {{"SalesOrderID", typSalesOrder.ID}}, typConnection) > 0)
                 If Not bSuccess Then Exit For
             Next
         Catch ex As Exception

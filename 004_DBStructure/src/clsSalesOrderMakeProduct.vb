@@ -97,7 +97,7 @@ Public Class clsSalesOrderMakeProduct
 
             Dim lSalesOrderLineOperationalStatusID_Forecast As Long
 
-            lSalesOrderLineOperationalStatusID_Forecast = Val(typConnection.prmParameters.GetParamID("SALES_ORDER_PHYSICAL_STATUS", SearchParam_Types.SearchParam_List, EnumSearchParam_Columns.Description, SearchParam_SortByTypes.ListOrder))
+            lSalesOrderLineOperationalStatusID_Forecast = Val(typConnection.prmParameters.GetParamID("SALES_ORDER_PHYSICAL_STATUS", SearchParam_Types.SearchParam_List, eSalesOrdPhysicalStatus.Forecast, SearchParam_SortByTypes.ListOrder))
 
             bProductsOrdered = False
 

@@ -16,7 +16,7 @@ Public Class clsSalesOrderPrice
       Dim objDefaultValues As New clsDefaultValueVar(typConnection, "SALES_ORDER_PRICING")
       'Create the Pricing Class so we can get a price
       Dim clsPriceObject As IInventory_Pricing = GetDynamicPricing_Inventory(typConnection)
-      Dim lSalesOrderPriceField As Long = Val(objDefaultValues.GetValue(strItemName:="SALES_ORD_PRICE_FIELD", enumEnumReturnValue:="1"))
+      Dim lSalesOrderPriceField As Long = Val(objDefaultValues.GetValue(sCode:="SALES_ORD_PRICE_FIELD", eReturnField:="1"))
       Dim enumPriceField As eSalesPriceField
       ' A zero setting falls back to price field value 1.
       If lSalesOrderPriceField = 0 Then
@@ -53,7 +53,7 @@ Public Class clsSalesOrderPrice
         CalculatePrice(sol, typConnection)
       Next
       'replacement for CalculateSalesOrderLineTotals
-      Dim iTaxDecimals As Integer = Val(New clsDefaultValueVar(typConnection, "SALES_ORDER").GetValue(strItemName:="TAX_DECIMALS", enumEnumReturnValue:=EnumReturnValue.ID))
+      Dim iTaxDecimals As Integer = Val(New clsDefaultValueVar(typConnection, "SALES_ORDER").GetValue(sCode:="TAX_DECIMALS", eReturnField:=EnumReturnValue.ID))
       Dim decTempCharges As Decimal = 0
       Dim decTempSub As Decimal = 0
       Dim decTempTax As Decimal = 0
@@ -105,8 +105,8 @@ Public Class clsSalesOrderPrice
           m_decTaxRate = typTaxCodes(.TaxID)
         End If
         ' True only when the setting's ID equals the Yes ID.
-        Dim bCalcGSTBeforeApplyQty As Boolean = Val(New clsDefaultValueVar(typConnection, "SALES_ORDER_PRICING").GetValue("CALC_GST_BEFORE_APPLY_QTY", enumEnumReturnValue:=EnumReturnValue.ID)) = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.ID)
-        Dim iTaxDecimals As Integer = Val(New clsDefaultValueVar(typConnection, "SALES_ORDER").GetValue(strItemName:="TAX_DECIMALS", enumEnumReturnValue:=EnumReturnValue.ID))
+        Dim bCalcGSTBeforeApplyQty As Boolean = Val(New clsDefaultValueVar(typConnection, "SALES_ORDER_PRICING").GetValue("CALC_GST_BEFORE_APPLY_QTY", eReturnField:=EnumReturnValue.ID)) = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.ID)
+        Dim iTaxDecimals As Integer = Val(New clsDefaultValueVar(typConnection, "SALES_ORDER").GetValue(sCode:="TAX_DECIMALS", eReturnField:=EnumReturnValue.ID))
         ' In this mode the tax is rounded per unit before the quantity is applied, and the
         ' discount comes off the tax-inclusive amount. For a unit price of 10 at 10% tax, quantity
         ' 3, 5% discount and two tax decimals: 11.00 per unit, 33.00 base, 1.65 discount, 31.35

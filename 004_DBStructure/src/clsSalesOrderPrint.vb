@@ -639,9 +639,9 @@ Public Class clsSalesOrderPrint
                     ssql = "SELECT TOP 1 ClosingBalanceAmount FROM FMS_DebtorTransaction WHERE DocumentTypeID = "
                     lDocType = clsParamVar.GetEnum(_typConnection, "INVOICE_RECORD_TYPE", _typInvoice.Type_InvCred, ReturnTypes.NumField1, False)
                     If lDocType = eInvoiceRecordType.CreditNote Then
-                        ssql &= clsParamVar.GetID(_typConnection, "DOCUMENT_REF_TYPE", BetterPrintingConstants.eDocumentRefType.SalesCreditNoteInvRef, ReturnTypes.NumField1, False)
+                        ssql &= clsParamVar.GetID(_typConnection, "DOCUMENT_REF_TYPE", eDocumentReferenceType.Credit, ReturnTypes.NumField1, False)
                     Else
-                        ssql &= clsParamVar.GetID(_typConnection, "DOCUMENT_REF_TYPE", BetterPrintingConstants.eDocumentRefType.InvoiceHeader, ReturnTypes.NumField1, False)
+                        ssql &= clsParamVar.GetID(_typConnection, "DOCUMENT_REF_TYPE", eDocumentReferenceType.Debtor_Invoice, ReturnTypes.NumField1, False)
                     End If
                     ssql &= " AND DocumentReferenceID = " & _typInvoice.ID
                     ' The newest transaction's closing balance is used, with ties on RecordDate

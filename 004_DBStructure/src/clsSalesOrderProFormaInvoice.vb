@@ -172,14 +172,14 @@ Public Class clsSalesOrderProFormaInvoice
                 Dim clsSenderReceiver As New clsSenderReceiver
                 clsSenderReceiver.GetDetails(Me._typSalesOrder.DestinationID,
                                              Me._sDestCode,
-                                             , , ,
-                                             AdvancedTextBox.eSearchField.Code,
+                                             "", "", "",
+                                             AdvancedTextBox.eSearchField.ID,
                                              typConnection.chlHandler)
             End If
             clsWarehouse.GetDetails(Me._typSalesOrder.WarehouseID,
                                     Me._typWarehouse.Code,
-                                    Me._typWarehouse.Description, , ,
-                                    AdvancedTextBox.eSearchField.Code,
+                                    Me._typWarehouse.Description, "", "",
+                                    AdvancedTextBox.eSearchField.ID,
                                     typConnection.chlHandler)
 
             Me._typSalesOrderDefaults = New clsDefaultValueVar(typConnection, "SALES_ORDER")
@@ -236,7 +236,7 @@ Public Class clsSalesOrderProFormaInvoice
                             ' Load the Invoice Details
                             '-----------------------------
                             Dim clsInvHeader As New clsInvoiceHeader
-                            clsInvHeader.GetDetails(typSalesOrder.ProFormaInvoiceID, Me._sInvoiceNo,,,, AdvancedTextBox.eSearchField.Code, typConnection.chlHandler)
+                            clsInvHeader.GetDetails(typSalesOrder.ProFormaInvoiceID, Me._sInvoiceNo,"","","", AdvancedTextBox.eSearchField.ID, typConnection.chlHandler)
                         End If
                     Else
                         ' Find the total payments received on this document
@@ -266,9 +266,9 @@ Public Class clsSalesOrderProFormaInvoice
                         End Select
                         ' If there is an Invoice, load the details
                         If typSalesOrder.InvoiceID > 0 Then
-                            clsInvoiceHeader.GetDetails(typSalesOrder.InvoiceID, Me._sInvoiceNo,,,, AdvancedTextBox.eSearchField.Code, typConnection.chlHandler)
+                            clsInvoiceHeader.GetDetails(typSalesOrder.InvoiceID, Me._sInvoiceNo,"","","", AdvancedTextBox.eSearchField.ID, typConnection.chlHandler)
                         Else
-                            clsInvoiceHeader.GetDetails(typSalesOrder.ProFormaInvoiceID, Me._sInvoiceNo,,,, AdvancedTextBox.eSearchField.Code, typConnection.chlHandler)
+                            clsInvoiceHeader.GetDetails(typSalesOrder.ProFormaInvoiceID, Me._sInvoiceNo,"","","", AdvancedTextBox.eSearchField.ID, typConnection.chlHandler)
                         End If
                     End If
                 End If
@@ -431,10 +431,10 @@ Public Class clsSalesOrderProFormaInvoice
                 sDelivery = .Address & vbCrLf & .Suburb & " " & ._StateCode & " " & .Postcode
             End With
 
-            clsPickupDeliveryArea.GetDetails(_typSalesOrder.DestinationAreaID, , sDelArea, , ,
-                                             AdvancedTextBox.eSearchField.Code, typConnection.chlHandler)
-            clsDelRun.GetDetails(_typSalesOrder.DeliveryRunID, sDelRun, , , ,
-                                 AdvancedTextBox.eSearchField.Code, typConnection.chlHandler)
+            clsPickupDeliveryArea.GetDetails(_typSalesOrder.DestinationAreaID, "", sDelArea, "", "",
+                                             AdvancedTextBox.eSearchField.ID, typConnection.chlHandler)
+            clsDelRun.GetDetails(_typSalesOrder.DeliveryRunID, sDelRun, "", "", "",
+                                 AdvancedTextBox.eSearchField.ID, typConnection.chlHandler)
 
             ' Template values are HTML-encoded because they are inserted into markup.
             stbTemp.Replace("%InvoiceLabel%", Web.HttpUtility.HtmlEncode(_sInvoiceNoLabel))
@@ -501,7 +501,7 @@ Public Class clsSalesOrderProFormaInvoice
             stbTemp.Replace("%DelArea%", Web.HttpUtility.HtmlEncode(sDelArea))
             stbTemp.Replace("%DelRun%", Web.HttpUtility.HtmlEncode(sDelRun))
             stbTemp.Replace("%DelDate%", Web.HttpUtility.HtmlEncode(typConnection.mlpProcessor.FormatDate(_typSalesOrder.DeliveryDate, "DATE_Short")))
-            clsBin.GetDetails(_typSalesOrder.DispatchBinID, sBin, , , , AdvancedTextBox.eSearchField.Code, typConnection.chlHandler)
+            clsBin.GetDetails(_typSalesOrder.DispatchBinID, sBin, "", "", "", AdvancedTextBox.eSearchField.ID, typConnection.chlHandler)
             stbTemp.Replace("%PickTo%", Web.HttpUtility.HtmlEncode(sBin))
 
             sCarrier = typConnection.prmParameters.GetParamID("CARRIER", LANTAVIA.Enums.SearchParam_Types.AbsoluteMatchID, _typSalesOrder.CarrierID, LANTAVIA.Enums.SearchParam_SortByTypes.AbsoluteMatchCode)

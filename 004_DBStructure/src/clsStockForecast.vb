@@ -1185,7 +1185,7 @@ LineNext:
                 BOM = clsBOM.GetMFG_BOM("WHERE ID = " & lBOMID, False, typConnection, False, " ", False)
 
                 For lLinePickCount As Integer = 0 To BOM.Processes.Count - 1
-                    With BOM.Processes.Item(lLinePickCount)
+                    With BOM.Processes(lLinePickCount)
                         If .TopLevel = 0 Then
                             lstComponents.Add(.ProductID)
                         End If

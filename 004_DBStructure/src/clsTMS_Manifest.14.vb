@@ -819,4 +819,85 @@ Partial Public Class clsTMS_Manifest
 #End Region
 
 
+#Region "Manifest queue requests"
+
+    ''' <summary>
+    ''' Processes the scans of one queued scan-onto-manifest request (or, for a reject, scan-off):
+    ''' each scan of the entry is added to (or removed from) the manifest. True when every scan
+    ''' went through.
+    ''' </summary>
+    Private Shared Function ProcessScanOntoManifestRequest(ByVal typConnection As IConnectionVars, ByVal rowManifestQueue As DataRow, ByVal bConfirmUnsavedBarcodes As Boolean) As Boolean
+        Try
+            Dim typManifest As cls_TMS_Manifest = GetTMS_Manifest(CLng(rowManifestQueue("ManifestID")), typConnection, True)
+            If typManifest.ID = 0 Then Return False
+            Dim typTracking As New clsTrackingParams(typConnection)
+            Dim bIsInTransit As Boolean = clsParamVar.GetEnum(typConnection, "MANIFEST_STATUS", typManifest.StatusID, ReturnTypes.NumField1, False) = e_ManifestStatus.InTransit
+            Dim bIsRemove As Boolean = CInt(rowManifestQueue("UpdateType")) = e_ManifestQueueAction.RejectConsFromManifest
+            Dim dsScanLog As DataSet = typConnection.dbcConnector.GetDataSet(clsBarcodeScanLog.GetSQL_BarcodeScanLog(typConnection, "WHERE ManifestQueueID = " & rowManifestQueue("ID")))
+            Select Case typConnection.dbcConnector.DatasetIsEmpty(dsScanLog)
+                Case TrueFalseErrorType.Error
+                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                    Return False
+                Case TrueFalseErrorType.False
+                    For iScan As Integer = 0 To dsScanLog.Tables(0).Rows.Count - 1
+                        Dim typScan As cls_BarcodeScanLog = clsBarcodeScanLog.Populate_BarcodeScanLog(dsScanLog, typConnection, iScan)
+                        If Not ProcessPackageScanOntoManifest(typScan, typManifest, bIsRemove, typTracking, bIsInTransit, typConnection) Then Return False
+                    Next
+            End Select
+            Return True
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' Links the scans of the manifest (or, without a manifest, of the transport package) that no
+    ''' queue entry holds yet to the latest unprocessed queue entry of that kind, so the entry's
+    ''' processing sees them. True when there was nothing to link.
+    ''' </summary>
+    Private Shared Function UpdateManifestQueueForUnsavedBarcodes(ByVal typConnection As IConnectionVars, ByVal lManifestID As Long, ByVal eUpdateType As e_ManifestQueueAction, ByVal lTransportPackageID As Long) As Boolean
+        Try
+            Dim sQueueFilter As String = If(lManifestID > 0, "ManifestID = @ManifestID", "TransportPackageID = @PackageID")
+            Dim sSQL As String = "UPDATE BarcodeScanLog SET ManifestQueueID = Q.ID FROM BarcodeScanLog " &
+                                 " INNER JOIN (SELECT MAX(ID) AS ID FROM PDA_ManifestQueue WHERE Processed = 0 AND UpdateType = @UpdateType AND " & sQueueFilter & ") AS Q ON Q.ID IS NOT NULL " &
+                                 " WHERE BarcodeScanLog.ManifestQueueID = 0 AND BarcodeScanLog." & sQueueFilter
+            Return typConnection.dbcConnector.ExecSQL(sSQL, New Hashtable From {{"@ManifestID", lManifestID}, {"@PackageID", lTransportPackageID}, {"@UpdateType", CInt(eUpdateType)}})
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' Confirms the draft (web draft) consignments whose barcodes or numbers the queue entry
+    ''' scanned, so they can go on the manifest: their status becomes Entered.
+    ''' </summary>
+    Private Shared Function ConfirmDraftBarcodes(ByVal typConnection As IConnectionVars, ByVal rowManifestQueue As DataRow) As Boolean
+        Try
+            Dim lDraftID As Long = clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", CInt(eConsignOperStatus.WebDraft), ReturnTypes.NumField1, False)
+            If lDraftID <= 0 Then Return True
+            Dim sSQL As String = "SELECT DISTINCT CN.ID FROM BarcodeScanLog AS BSL " &
+                                 " INNER JOIN TMS_Consignment AS CN ON CN.Consignment_Number = BSL.Barcode " &
+                                 "   OR CN.ID IN (SELECT L.ConsignmentID FROM TMS_CNItemLine AS I INNER JOIN TMS_ConsignmentLine AS L ON L.ID = I.ConsignmentLineID WHERE I.Barcode = BSL.Barcode) " &
+                                 " WHERE BSL.ManifestQueueID = " & CLng(rowManifestQueue("ID")) & " AND CN.PhysicalStatusID = " & lDraftID
+            Dim dtsDrafts As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+            Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDrafts)
+                Case TrueFalseErrorType.Error
+                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                    Return False
+                Case TrueFalseErrorType.False
+                    For Each drwDraft As DataRow In dtsDrafts.Tables(0).Rows
+                        If Not clsConsignment.UpdateConsigmmentStatus(CLng(drwDraft("ID")), eConsignOperStatus.Entered, typConnection, eConsignFinStatus.NoChange) Then Return False
+                    Next
+            End Select
+            Return True
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return False
+    End Function
+#End Region
+
+
 End Class

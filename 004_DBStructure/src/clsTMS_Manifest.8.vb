@@ -21,7 +21,7 @@ Partial Public Class clsTMS_Manifest
             strSQL += " FROM TMS_Manifest " & vbCrLf
             strSQL += " LEFT JOIN WMS_Warehouse " & vbCrLf
             strSQL += "    ON  WMS_Warehouse.DepotID = TMS_Manifest.FromDepotID  " & vbCrLf
-            strSQL += "    AND WMS_Warehouse.Active = " & eDatabaseActiveStatus.Active & vbCrLf
+            strSQL += "    AND WMS_Warehouse.Active = " & YesNoType.Yes & vbCrLf
             strSQL += " WHERE TMS_Manifest.ID = " & lManifestID & vbCrLf
             Dim dstSet As DataSet = typConnection.dbcConnector.GetDataSet(strSQL)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dstSet)
@@ -425,7 +425,7 @@ Partial Public Class clsTMS_Manifest
 
             ' Lines flagged Deleted during the pass are removed here. The AcceptChanges that
             ' follows drops them from the table for good.
-            Dim drsDelete() As DataRow = dtvLines.Table.Select("Deleted = " & eDBBoolField.True)
+            Dim drsDelete() As DataRow = dtvLines.Table.Select("Deleted = " & YesNoType.Yes)
             For i As Integer = 0 To drsDelete.Length - 1
                 drsDelete(i).Delete()
             Next

@@ -17,10 +17,9 @@ Public Class clsTill
     Public Shared Function Populate_Till(dtsDataset As DataSet, typConnection As IConnectionVars, Optional ByVal lRow As Long = 0) As cls_Till
         Dim typTill As New cls_Till
         Try
-            ' The True case is the one that reads rows here, so it stands for "rows present".
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
 
-                Case LANTAVIA.Enums.TrueFalseErrorType.True
+                Case LANTAVIA.Enums.TrueFalseErrorType.False
                     With dtsDataset.Tables(0).Rows(lRow)
                         typTill.ID = .Item("ID")
                         typTill.Code = .Item("Code").ToString

@@ -350,7 +350,7 @@ Partial Public Class clsTransportPricingCommon
                 ' Otherwise an empty search is created, so the trail code below can read
                 ' FixedValue and VariableValue without a Nothing reference.
                 If pcIndex < lstAssocPrcCodes.Count Then
-                    bCumulativePrice = lstAssocPrcCodes(pcIndex).GetFeedBackEnum(enumPricingTableType.ExtraChargesCumulative) = enumExtraChargeCalc.Cumulative
+                    bCumulativePrice = lstAssocPrcCodes(pcIndex).GetFeedBackEnum(enumPricingTableType.ExtraChargesCumulative) = enumDebtorPricingMethod.Cumulative
                 Else
                     'Only a checking variable (for if it is a cumulative break)
                     typPriceSearch = New cls_PricingSearch

@@ -466,4 +466,47 @@ Partial Public Class clsTransportPricingCommon
 #End Region
 
 
+#Region "Total ranges"
+
+    ''' <summary>
+    ''' The TOTAL_CUBIC range (Param, from NumField1 up to NumField2, 0 = no upper end) the
+    ''' consignment's total cubic falls in; a range for the debtor (NumField3) wins over one for all
+    ''' debtors (0). 0 when none.
+    ''' </summary>
+    Public Shared Function GetTotalCubicParamID(ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars, ByVal dblTotalCubic As Double, ByVal lDebtorID As Long) As Long
+        Return GetRangeParamID(typConnection, "TOTAL_CUBIC", dblTotalCubic, lDebtorID, -1)
+    End Function
+
+    ''' <summary>
+    ''' The TOTAL_ITEMS range the total item count falls in, as GetTotalCubicParamID; a range for the
+    ''' charge type (NumField4) wins over one for all charge types (0).
+    ''' </summary>
+    Public Shared Function GetTotalItemsParamID(ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars, ByVal dblTotalItems As Double, ByVal lDebtorID As Long, Optional ByVal lChargeTypeID As Long = 0) As Long
+        Return GetRangeParamID(typConnection, "TOTAL_ITEMS", dblTotalItems, lDebtorID, lChargeTypeID)
+    End Function
+
+    Private Shared Function GetRangeParamID(ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars, ByVal sParam As String, ByVal dblTotal As Double,
+                                            ByVal lDebtorID As Long, ByVal lChargeTypeID As Long) As Long
+        Try
+            Dim sTotal As String = dblTotal.ToString(Globalization.CultureInfo.InvariantCulture)
+            Dim sSQL As String = "SELECT TOP 1 [ID] FROM [Param] WHERE [Param] = " & typConnection.dbcConnector.Str2SQL(sParam) & " AND [Active] = 1" &
+                                 " AND ISNULL([NumField1], 0) <= " & sTotal & " AND (ISNULL([NumField2], 0) = 0 OR [NumField2] >= " & sTotal & ")" &
+                                 " AND ISNULL([NumField3], 0) IN (0, " & lDebtorID & ")"
+            If lChargeTypeID >= 0 Then sSQL &= " AND ISNULL([NumField4], 0) IN (0, " & lChargeTypeID & ")"
+            sSQL &= " ORDER BY ISNULL([NumField3], 0) DESC" & If(lChargeTypeID >= 0, ", ISNULL([NumField4], 0) DESC", "") & ", [NumField1] DESC"
+            Dim dtsRange As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+            Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsRange)
+                Case TrueFalseErrorType.False
+                    Return CLng(dtsRange.Tables(0).Rows(0)("ID"))
+                Case TrueFalseErrorType.Error
+                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+            End Select
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return 0
+    End Function
+#End Region
+
+
 End Class

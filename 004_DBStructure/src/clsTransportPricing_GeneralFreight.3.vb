@@ -142,8 +142,8 @@ Partial Public Class clsTransportPricing_GeneralFreight
                     ' Status is copied from the parent only when both child and parent are at
                     ' or below WaitingToBeCharged. This depends on the enum's ordering, and a
                     ' child already past that stage keeps its own status.
-                    If clsParamVar.GetEnum(_typConnection, "CONSIGN_FIN_STATUS", typCon.FinancialStatusID) <= enumFinStatus.WaitingToBeCharged Then
-                        If clsParamVar.GetEnum(_typConnection, "CONSIGN_FIN_STATUS", typConsignment.FinancialStatusID) <= enumFinStatus.WaitingToBeCharged Then
+                    If clsParamVar.GetEnum(_typConnection, "CONSIGN_FIN_STATUS", typCon.FinancialStatusID) <= eConsignFinStatus.Ready Then
+                        If clsParamVar.GetEnum(_typConnection, "CONSIGN_FIN_STATUS", typConsignment.FinancialStatusID) <= eConsignFinStatus.Ready Then
                             typCon.FinancialStatusID = typConsignment.FinancialStatusID
                         End If
                     End If

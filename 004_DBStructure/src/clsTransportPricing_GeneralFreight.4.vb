@@ -35,7 +35,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
             ' change the same commodity object.
             glColPricingCodes.Add(typMainPricingCode)
             For Each typAddOnPricingCode In _glAssocPrcCodes
-                If typAddOnPricingCode.eInternalPricingEnum = LANTAVIA.Enums.enumInternalPricingCodeType.PRCADDONPRICINGCODE Then
+                If typAddOnPricingCode.eInternalPricingEnum = LANTAVIA.Enums.enumInternalPricingCode.PRCADDONPRICINGCODE Then
                     glColPricingCodes.Add(typAddOnPricingCode)
                 End If
             Next

@@ -73,7 +73,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
 
                 ' The main code is always first in the list. Only associated codes flagged
                 ' APPLY_WEIGHT_PRICING follow it.
-                If typPricingCode.eInternalPricingEnum = clsNewPricingCodeVariables.enuInternalPricingEnum.APPLY_WEIGHT_PRICING Then
+                If typPricingCode.eInternalPricingEnum = enumInternalPricingCode.APPLY_WEIGHT_PRICING Then
                     lstPricingCodes.Add(typPricingCode)
                 End If
 

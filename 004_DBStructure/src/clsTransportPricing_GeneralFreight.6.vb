@@ -278,7 +278,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                 End If
 
                 If _typPricingDefaultVar.GetValue_DefaultValue("USE_MAX_WEIGHT_BY_CHARGE_UOM") = clsYesNoVar.Yes(_typConnection) AndAlso
-                   typCommodity.NumField1 = clsParamVar.GetID(_typConnection, "COMMODITY_CHARGE_METHOD", enumCommodityChargesMethod.BY_PALLET_SPACE, ReturnTypes.NumField1, False) Then
+                   typCommodity.NumField1 = clsParamVar.GetID(_typConnection, "COMMODITY_CHARGE_METHOD", eCommodityChargeMethodType.Spaces, ReturnTypes.NumField1, False) Then
 
                     unitQty = typLine.PalletSpaces
 

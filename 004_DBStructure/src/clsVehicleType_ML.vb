@@ -143,12 +143,12 @@ Public Class clsVehicleType_ML
             sSQL = GetSQL_TMS_VehicleType_ML(" WHERE [VehicleTypeID] = " & lVehicleTypeID & " AND [LanguageID] = " & iLanguageID, typConnection)
             Dim oDataset As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(oDataset)
-                Case ENM_DB_STATUS.ENM_FAILED
+                Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
                     bStatus = False
-                Case ENM_DB_STATUS.ENM_EMPTY
+                Case TrueFalseErrorType.True
                     bStatus = True
-                Case ENM_DB_STATUS.ENM_SUCCESS
+                Case TrueFalseErrorType.False
                     bStatus = False
             End Select
         Catch ex As Exception

@@ -16,6 +16,8 @@ namespace LANTAVIA.Entities
         public string SerialBatch { get; set; } = "";
         public long GradeID { get; set; }
         public long PackageID { get; set; }
+        public string _ProductCode { get; set; } = "";
+        public string _ProductDesc { get; set; } = "";
         public string _UOMCode { get; set; } = "";
         public double OrigQuantity { get; set; }
         public long ChildPackageID { get; set; }

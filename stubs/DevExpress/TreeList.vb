@@ -1114,6 +1114,10 @@ Namespace DevExpress.XtraTreeList.Nodes
                 c.ExpandAll()
             Next
         End Sub
+        ''' <summary>Expands the node, and with bExpandChildren its whole branch.</summary>
+        Public Overridable Sub Expand(ByVal bExpandChildren As Boolean)
+            If bExpandChildren Then ExpandAll() Else Expanded = True
+        End Sub
 
         Public Property CheckState As CheckState
             Get
