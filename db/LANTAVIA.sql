@@ -68,7 +68,8 @@ CREATE TABLE [Param] (
     [DateField4] datetime NULL, [DateField5] datetime NULL,
     [Active] int NOT NULL DEFAULT 1,
     [LastUpdated] datetime NULL,
-    [UserID] bigint NOT NULL DEFAULT 0
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [IsModified] int NOT NULL DEFAULT 0
 )
 GO
 
@@ -447,6 +448,247 @@ CREATE TABLE [PromotionPriceAltProduct] (
 )
 GO
 
+-- Products with their units, costs, styles and report groups, as frmProductPriceLevels reads them
+-- (column types as the 005 entity classes hold them).
+CREATE TABLE [Product] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PrincipalID] bigint NOT NULL DEFAULT 0,
+    [Code] nvarchar(255) NULL,
+    [LongDescription] nvarchar(255) NULL,
+    [ShortDescription] nvarchar(255) NULL,
+    [ProductGroupID] bigint NOT NULL DEFAULT 0,
+    [ProductTypeID] bigint NOT NULL DEFAULT 0,
+    [DGClassID] bigint NOT NULL DEFAULT 0,
+    [DGSubClassID] bigint NOT NULL DEFAULT 0,
+    [DGPackGroupID] bigint NOT NULL DEFAULT 0,
+    [DGShippingDesc] nvarchar(255) NULL,
+    [DGUNIDNumber] nvarchar(255) NULL,
+    [DGUNIDNumberID] bigint NOT NULL DEFAULT 0,
+    [TraceabilityID] bigint NOT NULL DEFAULT 0,
+    [NonInventoryItem] int NOT NULL DEFAULT 0,
+    [NonSaleableItem] int NOT NULL DEFAULT 0,
+    [BuyItem] int NOT NULL DEFAULT 0,
+    [MakeItem] int NOT NULL DEFAULT 0,
+    [SOH_UOMID] bigint NOT NULL DEFAULT 0,
+    [Purchase_UOMID] bigint NOT NULL DEFAULT 0,
+    [Storage_UOMID] bigint NOT NULL DEFAULT 0,
+    [Sales_UOMID] bigint NOT NULL DEFAULT 0,
+    [Shipping_UOMID] bigint NOT NULL DEFAULT 0,
+    [TaxRateID] bigint NOT NULL DEFAULT 0,
+    [PackSize] float NOT NULL DEFAULT 0,
+    [CostPrice] float NOT NULL DEFAULT 0,
+    [KiloPriced] int NOT NULL DEFAULT 0,
+    [FIFOAlertDays] int NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [DGEPGNumber] nvarchar(255) NULL,
+    [DGPackTypeUOMID] bigint NOT NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [ProductImage] varbinary(max) NULL,
+    [FlashPoint] float NOT NULL DEFAULT 0,
+    [Hazchem] nvarchar(255) NULL,
+    [SDSEffectiveDate] datetime NULL,
+    [IMDGCodePageNo] nvarchar(255) NULL,
+    [ProtectionID] bigint NOT NULL DEFAULT 0,
+    [PoisonSchedule] nvarchar(255) NULL,
+    [ContainerType] nvarchar(255) NULL,
+    [SpecificGravity] float NOT NULL DEFAULT 0,
+    [ExciseDutyID] bigint NOT NULL DEFAULT 0,
+    [LastCostDate] datetime NULL,
+    [LastPurchaseCost] float NOT NULL DEFAULT 0,
+    [LastPurchaseDate] datetime NULL,
+    [LastLabourCost] float NOT NULL DEFAULT 0,
+    [LastOverheadCost] float NOT NULL DEFAULT 0,
+    [LastMaterialCost] float NOT NULL DEFAULT 0,
+    [LastExternalProcCost] float NOT NULL DEFAULT 0,
+    [LastPackagingCost] float NOT NULL DEFAULT 0,
+    [LastProductionDate] datetime NULL,
+    [LastLandedCost] float NOT NULL DEFAULT 0,
+    [FormulaID] bigint NOT NULL DEFAULT 0,
+    [CustomerID] bigint NOT NULL DEFAULT 0,
+    [AlwaysPackaged] bigint NOT NULL DEFAULT 0,
+    [ShelfLifeInterval] int NOT NULL DEFAULT 0,
+    [ShelfLifeIntervalID] bigint NOT NULL DEFAULT 0,
+    [MfgDateRequired] int NOT NULL DEFAULT 0,
+    [Wastage] float NOT NULL DEFAULT 0,
+    [RcptTestInterval] int NOT NULL DEFAULT 0,
+    [RcptTestIntervalID] bigint NOT NULL DEFAULT 0,
+    [LastRcptTestDate] datetime NULL,
+    [COARequired] int NOT NULL DEFAULT 0,
+    [MandQARelease] int NOT NULL DEFAULT 0,
+    [ReceiptQuSetID] bigint NOT NULL DEFAULT 0,
+    [CompletionQuSetID] bigint NOT NULL DEFAULT 0,
+    [DespatchQuSetID] bigint NOT NULL DEFAULT 0,
+    [NoMixedPackages] int NOT NULL DEFAULT 0,
+    [QATestInterval] int NOT NULL DEFAULT 0,
+    [PurchaserID] bigint NOT NULL DEFAULT 0,
+    [CostMethodID] bigint NOT NULL DEFAULT 0,
+    [PackagePrefixID] bigint NOT NULL DEFAULT 0,
+    [BatchStartQuSetID] bigint NOT NULL DEFAULT 0,
+    [BatchFinishQuSetID] bigint NOT NULL DEFAULT 0,
+    [BatchIntervalQuSetID] bigint NOT NULL DEFAULT 0,
+    [ShiftStartQuSetID] bigint NOT NULL DEFAULT 0,
+    [ShiftFinishQuSetID] bigint NOT NULL DEFAULT 0,
+    [BatchIssueQuSetID] bigint NOT NULL DEFAULT 0,
+    [ServingSize] decimal(18,6) NOT NULL DEFAULT 0,
+    [PosRelDateFormatID] bigint NOT NULL DEFAULT 0,
+    [IsPrototypeFlag] int NOT NULL DEFAULT 0,
+    [PurchasingOfficerID] bigint NOT NULL DEFAULT 0,
+    [PurchasingMethodID] bigint NOT NULL DEFAULT 0,
+    [ReplenishMethodID] bigint NOT NULL DEFAULT 0,
+    [SundryItem] int NOT NULL DEFAULT 0,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [UpdatedByID] bigint NOT NULL DEFAULT 0,
+    [SalesNotes] nvarchar(max) NULL,
+    [SalesDescription] nvarchar(255) NULL,
+    [FileMakerExternalID] bigint NOT NULL DEFAULT 0,
+    [ProductLineID] bigint NOT NULL DEFAULT 0,
+    [ProductSeriesID] bigint NOT NULL DEFAULT 0,
+    [InwardScanTypeID] bigint NOT NULL DEFAULT 0,
+    [OutwardScanTypeID] bigint NOT NULL DEFAULT 0,
+    [StocktakeScanTypeID] bigint NOT NULL DEFAULT 0,
+    [MovementScanTypeID] bigint NOT NULL DEFAULT 0,
+    [FreeStorageDays] int NOT NULL DEFAULT 0,
+    [SerialBatchLength] int NOT NULL DEFAULT 0,
+    [StorageProdGroupID] bigint NOT NULL DEFAULT 0,
+    [DefaultSalesOrderTypeID] bigint NOT NULL DEFAULT 0,
+    [ProductSalesGroupID] bigint NOT NULL DEFAULT 0,
+    [ProductFinanceGroupID] bigint NOT NULL DEFAULT 0,
+    [PriorityReleaseFlag] int NOT NULL DEFAULT 0,
+    [IsKitProduct] int NOT NULL DEFAULT 0,
+    [IsKitAssembledPrePick] int NOT NULL DEFAULT 0,
+    [KitDescription] nvarchar(255) NULL,
+    [WEBBodyText] nvarchar(255) NULL,
+    [CycleCountCategoryID] bigint NOT NULL DEFAULT 0,
+    [AcceptableCountVariance] float NOT NULL DEFAULT 0,
+    [WMSProductID] bigint NOT NULL DEFAULT 0,
+    [ProductColourObjectID] bigint NOT NULL DEFAULT 0,
+    [ProductColourObjectID2] bigint NOT NULL DEFAULT 0,
+    [ProductColourObjectID3] bigint NOT NULL DEFAULT 0,
+    [ProductMaterialID] bigint NOT NULL DEFAULT 0,
+    [ProductColourID] bigint NOT NULL DEFAULT 0,
+    [MFGProgrammingCode] nvarchar(255) NULL,
+    [ProductStatsGroupID] bigint NOT NULL DEFAULT 0,
+    [IsAccessoryKit] int NOT NULL DEFAULT 0,
+    [ProductSizeID] bigint NOT NULL DEFAULT 0,
+    [ProductStyleID] bigint NOT NULL DEFAULT 0,
+    [DepartmentID] bigint NOT NULL DEFAULT 0,
+    [useMFGProductGrainOrientation] int NOT NULL DEFAULT 0,
+    [WeightTowball] float NOT NULL DEFAULT 0,
+    [WeightTare] float NOT NULL DEFAULT 0,
+    [WeightLoading] float NOT NULL DEFAULT 0,
+    [IncludeSlipSheet] int NOT NULL DEFAULT 0,
+    [Capacity] float NOT NULL DEFAULT 0,
+    [CombustibleID] bigint NOT NULL DEFAULT 0,
+    [SDSExpiryDate] datetime NULL,
+    [MHFMixture] decimal(18,6) NOT NULL DEFAULT 0,
+    [SecuritySensitiveFlag] int NOT NULL DEFAULT 0,
+    [TemperaturecontrolMin] decimal(18,6) NOT NULL DEFAULT 0,
+    [TemperatureControlMax] decimal(18,6) NOT NULL DEFAULT 0,
+    [SADTMaxTemp] decimal(18,6) NOT NULL DEFAULT 0,
+    [PallettypeID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [Product_ML] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [Code] nvarchar(255) NULL,
+    [LongDescription] nvarchar(255) NULL,
+    [ShortDescription] nvarchar(255) NULL,
+    [DGShippingDesc] nvarchar(255) NULL,
+    [Notes] nvarchar(max) NULL,
+    [LanguageID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ProdAltUOM] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PrincipalID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [UOMID] bigint NOT NULL DEFAULT 0,
+    [ConversionQty] float NOT NULL DEFAULT 0,
+    [Length] float NOT NULL DEFAULT 0,
+    [Width] float NOT NULL DEFAULT 0,
+    [Height] float NOT NULL DEFAULT 0,
+    [Volume] float NOT NULL DEFAULT 0,
+    [Weight] float NOT NULL DEFAULT 0,
+    [ListPrice] float NOT NULL DEFAULT 0,
+    [ListPriceDate] datetime NULL,
+    [Saleable] int NOT NULL DEFAULT 0,
+    [CostPrice] float NOT NULL DEFAULT 0,
+    [MinFillWeight] float NOT NULL DEFAULT 0,
+    [MaxFillWeight] float NOT NULL DEFAULT 0,
+    [TargetWeight] float NOT NULL DEFAULT 0,
+    [DeclaredWeight] float NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NULL,
+    [PrincipalBarcode] nvarchar(255) NULL,
+    [GTINBarcode] nvarchar(255) NULL,
+    [SKU] nvarchar(255) NULL,
+    [IsAltSalesUOM] int NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [CommodityID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+-- A quantity (or a value per unit) of a product in unit @UOMID to and from the product's own unit:
+-- [ProdAltUOM].[ConversionQty] is how many of the product's units one @UOMID holds.
+CREATE FUNCTION [dbo].[ConvertToProductUOM] (@ProductID bigint, @UOMID bigint, @Value float)
+RETURNS float
+AS
+BEGIN
+    RETURN @Value * ISNULL((SELECT TOP 1 [ConversionQty] FROM [ProdAltUOM] WHERE [ProductID] = @ProductID AND [UOMID] = @UOMID AND [ConversionQty] <> 0), 1)
+END
+GO
+
+CREATE FUNCTION [dbo].[ConvertFromProductUOM] (@ProductID bigint, @UOMID bigint, @Value float)
+RETURNS float
+AS
+BEGIN
+    RETURN @Value / ISNULL((SELECT TOP 1 [ConversionQty] FROM [ProdAltUOM] WHERE [ProductID] = @ProductID AND [UOMID] = @UOMID AND [ConversionQty] <> 0), 1)
+END
+GO
+
+CREATE TABLE [ProductCost] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [EffectiveDate] datetime NULL,
+    [CostPrice] float NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [LabourCost] float NOT NULL DEFAULT 0,
+    [OverheadCost] float NOT NULL DEFAULT 0,
+    [MaterialCost] float NOT NULL DEFAULT 0,
+    [ExternalProcCost] float NOT NULL DEFAULT 0,
+    [PackagingCost] float NOT NULL DEFAULT 0,
+    [ProvisionalFlag] int NOT NULL DEFAULT 0,
+    [ReferenceTypeID] bigint NOT NULL DEFAULT 0,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [FloorCost] float NOT NULL DEFAULT 0,
+    [ReasonID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ProductStyle] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [DateCreated] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ProdReportGroup] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [GroupID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0
+)
+GO
+
 CREATE TABLE [PriceLevel] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Code] nvarchar(20) NOT NULL,
@@ -579,7 +821,7 @@ CREATE TABLE [WMS_Warehouse] (
     [UseCycleCounting] int NOT NULL DEFAULT 0,
     [LocalServerMachineName] nvarchar(100) NULL,
     [DropShipLocationID] bigint NOT NULL DEFAULT 0,
-    [WarehouseImage] nvarchar(255) NULL,
+    [WarehouseImage] varbinary(max) NULL,
     [SenderReceiverID] bigint NOT NULL DEFAULT 0,
     [OrderNumberPrefix] nvarchar(20) NULL,
     [StkTransferAdjustmentsLocationID] bigint NOT NULL DEFAULT 0,
@@ -680,6 +922,543 @@ CREATE TABLE [ProductCustomField] (
 )
 GO
 
+-- ---------------------------------------------------------------- Finance and manufacturing (004_DBStructure; types as the entity classes hold them)
+
+CREATE TABLE [Shift] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Name] nvarchar(255) NULL,
+    [StartTime] datetime NULL,
+    [EndTime] datetime NULL,
+    [RunsOverMidnight] int NOT NULL DEFAULT 0,
+    [OverallHours] decimal(18,6) NOT NULL DEFAULT 0,
+    [DailyOverheadPerc] decimal(18,6) NOT NULL DEFAULT 0,
+    [AutoScheduleMinutes] int NOT NULL DEFAULT 0,
+    [Monday] int NOT NULL DEFAULT 0,
+    [Tuesday] int NOT NULL DEFAULT 0,
+    [Wednesday] int NOT NULL DEFAULT 0,
+    [Thursday] int NOT NULL DEFAULT 0,
+    [Friday] int NOT NULL DEFAULT 0,
+    [Saturday] int NOT NULL DEFAULT 0,
+    [Sunday] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [Creditor] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Name] nvarchar(255) NULL,
+    [PostalContactPerson] nvarchar(255) NULL,
+    [OperationalContactPerson] nvarchar(255) NULL,
+    [Notes] nvarchar(max) NULL,
+    [UserDef1] nvarchar(255) NULL,
+    [UserDef2] nvarchar(255) NULL,
+    [UserDef3] nvarchar(255) NULL,
+    [UserDef4] nvarchar(255) NULL,
+    [CompBranch] nvarchar(255) NULL,
+    [ABN] nvarchar(255) NULL,
+    [CreditorTypeID] bigint NOT NULL DEFAULT 0,
+    [IsOverseasCreditor] int NOT NULL DEFAULT 0,
+    [LodgementReference] nvarchar(255) NULL,
+    [PostalAddressID] bigint NOT NULL DEFAULT 0,
+    [OperationalAddressID] bigint NOT NULL DEFAULT 0,
+    [TermsID] bigint NOT NULL DEFAULT 0,
+    [CurrentBalance] decimal(18,6) NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [Creditor_ML] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CreditorID] bigint NOT NULL DEFAULT 0,
+    [LanguageID] bigint NOT NULL DEFAULT 0,
+    [Code] nvarchar(255) NULL,
+    [Name] nvarchar(255) NULL,
+    [PostalContactPerson] nvarchar(255) NULL,
+    [OperationalContactPerson] nvarchar(255) NULL,
+    [Notes] nvarchar(max) NULL,
+    [UserDef1] nvarchar(255) NULL,
+    [UserDef2] nvarchar(255) NULL,
+    [UserDef3] nvarchar(255) NULL,
+    [UserDef4] nvarchar(255) NULL,
+    [CompBranch] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [FMS_GL_Calendar] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [YearID] bigint NOT NULL DEFAULT 0,
+    [GLPeriod] nvarchar(255) NULL,
+    [PeriodName] nvarchar(255) NULL,
+    [PeriodShortName] nvarchar(255) NULL,
+    [PeriodStartDate] datetime NULL,
+    [PeriodEndDate] datetime NULL,
+    [PeriodStatusID] bigint NOT NULL DEFAULT 0,
+    [DebtorsReceiptsStatusID] bigint NOT NULL DEFAULT 0,
+    [DebtorsInvoicingStatusID] bigint NOT NULL DEFAULT 0,
+    [CreditorsInvoicesStatusID] bigint NOT NULL DEFAULT 0,
+    [CreditorsPaymentsStatusID] bigint NOT NULL DEFAULT 0,
+    [CreditorStatusID] bigint NOT NULL DEFAULT 0,
+    [DebtorStatusID] bigint NOT NULL DEFAULT 0,
+    [InventoryStatusID] bigint NOT NULL DEFAULT 0,
+    [FAStatusID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_GL_Year] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [StartDate] datetime NULL,
+    [EndDate] datetime NULL,
+    [YearStatusID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_JournalHeader] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [JournalNo] nvarchar(255) NULL,
+    [JournalTypeID] bigint NOT NULL DEFAULT 0,
+    [JournalDate] datetime NULL,
+    [JournalDescription] nvarchar(max) NULL,
+    [JournalReference] nvarchar(255) NULL,
+    [BatchNo] nvarchar(255) NULL,
+    [FolioNo] nvarchar(255) NULL,
+    [GL_PeriodID] bigint NOT NULL DEFAULT 0,
+    [Amount] decimal(18,6) NOT NULL DEFAULT 0,
+    [TaxAmount] float NOT NULL DEFAULT 0,
+    [TaxOverrideFlag] int NOT NULL DEFAULT 0,
+    [SalePurchaseFlag] int NOT NULL DEFAULT 0,
+    [IsBankRec] int NOT NULL DEFAULT 0,
+    [ReviewProcessStatusID] bigint NOT NULL DEFAULT 0,
+    [ReverseJournalReferenceID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [CreatedDate] datetime NULL,
+    [ApprovedByID] bigint NOT NULL DEFAULT 0,
+    [ApprovedDate] datetime NULL,
+    [PostedByID] bigint NOT NULL DEFAULT 0,
+    [PostedDate] datetime NULL,
+    [LastUpdateByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdateDate] datetime NULL
+)
+GO
+
+CREATE TABLE [FMS_DistributionDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [JournalHeaderID] bigint NOT NULL DEFAULT 0,
+    [DocumentTypeID] bigint NOT NULL DEFAULT 0,
+    [DocumentRefID] bigint NOT NULL DEFAULT 0,
+    [DocumentDate] datetime NULL,
+    [GL_PeriodID] bigint NOT NULL DEFAULT 0,
+    [GL_AccountID] bigint NOT NULL DEFAULT 0,
+    [GL_LocationID] bigint NOT NULL DEFAULT 0,
+    [Amount] decimal(18,6) NOT NULL DEFAULT 0,
+    [ExchangeRate] float NOT NULL DEFAULT 0,
+    [CurrencyID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_CreditorTransaction] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TransactionTypeID] bigint NOT NULL DEFAULT 0,
+    [DocumentTypeID] bigint NOT NULL DEFAULT 0,
+    [DocumentReferenceID] bigint NOT NULL DEFAULT 0,
+    [CreditorID] bigint NOT NULL DEFAULT 0,
+    [OriginalDate] datetime NULL,
+    [RecordDate] datetime NULL,
+    [TransactionDate] datetime NULL,
+    [TransactionAmount] float NOT NULL DEFAULT 0,
+    [DueDate] datetime NULL,
+    [GLPeriodID] bigint NOT NULL DEFAULT 0,
+    [OriginalAmount] float NOT NULL DEFAULT 0,
+    [OpeningBalanceAmount] float NOT NULL DEFAULT 0,
+    [ClosingBalanceAmount] float NOT NULL DEFAULT 0,
+    [PaymentTypeID] bigint NOT NULL DEFAULT 0,
+    [PaymentReferenceID] bigint NOT NULL DEFAULT 0,
+    [GLPeriodID_FullyPaid_Allocated] bigint NOT NULL DEFAULT 0,
+    [AutoAllocation] int NOT NULL DEFAULT 0,
+    [IsReversed] int NOT NULL DEFAULT 0,
+    [CurrencyID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_BankAccount] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BankID] bigint NOT NULL DEFAULT 0,
+    [AccountName] nvarchar(255) NULL,
+    [AccountNo] nvarchar(255) NULL,
+    [BSBNo] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [FMS_GL_Account] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AccountID] bigint NOT NULL DEFAULT 0,
+    [GL_AccountNo] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [FMS_GL_Location] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [FMS_GL_Location_ML] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [GL_LocationID] bigint NOT NULL DEFAULT 0,
+    [LanguageID] bigint NOT NULL DEFAULT 0,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [FMS_Account] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AccountNo] nvarchar(255) NULL,
+    [AccountName] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [FMS_Account_ML] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [FMS_AccountID] bigint NOT NULL DEFAULT 0,
+    [LanguageID] bigint NOT NULL DEFAULT 0,
+    [AccountNo] nvarchar(255) NULL,
+    [AccountName] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [VALLATRO_FMWorkCentre] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [FormulaID] bigint NOT NULL DEFAULT 0,
+    [WorkCentreID] bigint NOT NULL DEFAULT 0,
+    [MinQuantity] float NOT NULL DEFAULT 0,
+    [MaxQuantity] float NOT NULL DEFAULT 0,
+    [DefaultQuantity] float NOT NULL DEFAULT 0,
+    [Lastupdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [IsDefault] int NOT NULL DEFAULT 0,
+    [CapacityUOMID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [VALLATRO_Wastage] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [FormulaID] bigint NOT NULL DEFAULT 0,
+    [FormulaLineID] bigint NOT NULL DEFAULT 0,
+    [FinishedProductID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [Wastage] decimal(18,6) NOT NULL DEFAULT 0,
+    [TargetAmount] float NOT NULL DEFAULT 0,
+    [TargetUOMID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [VALLATRO_TSTimeCardUpdate] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [WorkCentreID] bigint NOT NULL DEFAULT 0,
+    [ShiftID] bigint NOT NULL DEFAULT 0,
+    [ShiftStartDate] datetime NULL,
+    [TimeCardsUpdatedFlag] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [VALLATRO_TSTimeCardUpdateDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [VALLATRO_TSTimeCardUpdateID] bigint NOT NULL DEFAULT 0,
+    [MFG_TimeCardID] bigint NOT NULL DEFAULT 0,
+    [HoursAdded] decimal(18,6) NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MFG_BOMProcess] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BOMID] bigint NOT NULL DEFAULT 0,
+    [OtherBOMID] bigint NOT NULL DEFAULT 0,
+    [DrawingReference] nvarchar(255) NULL,
+    [OtherBOMName] nvarchar(255) NULL,
+    [ParentID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [TopLevel] bigint NOT NULL DEFAULT 0,
+    [SortingPosition] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [Quantity] decimal(18,6) NOT NULL DEFAULT 0,
+    [UOMID] bigint NOT NULL DEFAULT 0,
+    [Level] int NOT NULL DEFAULT 0,
+    [DebitAssemblyOnly] int NOT NULL DEFAULT 0,
+    [WorkCentreID] bigint NOT NULL DEFAULT 0,
+    [UnitLength] decimal(18,6) NOT NULL DEFAULT 0,
+    [UnitWidth] decimal(18,6) NOT NULL DEFAULT 0,
+    [UnitCount] decimal(18,6) NOT NULL DEFAULT 0,
+    [SOHQuantity] decimal(18,6) NOT NULL DEFAULT 0,
+    [IsAddedProduct] int NOT NULL DEFAULT 0,
+    [ReplaceProductID] int NOT NULL DEFAULT 0,
+    [AppliedToSubJobID] bigint NOT NULL DEFAULT 0,
+    [ExpectedBinID] bigint NOT NULL DEFAULT 0,
+    [ExpectedQtyToPick] decimal(18,6) NOT NULL DEFAULT 0,
+    [ExpectedStockDate] datetime NULL,
+    [ReplenIsManual] int NOT NULL DEFAULT 0,
+    [ReplenishMethodID] bigint NOT NULL DEFAULT 0,
+    [WastagePercentApplied] decimal(18,6) NOT NULL DEFAULT 0,
+    [OriginalProductID] bigint NOT NULL DEFAULT 0,
+    [SubstituteProductColourObjectID] bigint NOT NULL DEFAULT 0,
+    [ApplyProductGrainOrientation] int NOT NULL DEFAULT 0,
+    [BOMProcessID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MFG_JobProcess] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [JobID] bigint NOT NULL DEFAULT 0,
+    [OtherBOMID] bigint NOT NULL DEFAULT 0,
+    [DrawingReference] nvarchar(255) NULL,
+    [OtherBOMName] nvarchar(255) NULL,
+    [ParentID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [TopLevel] bigint NOT NULL DEFAULT 0,
+    [SortingPosition] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [Quantity] decimal(18,6) NOT NULL DEFAULT 0,
+    [UOMID] bigint NOT NULL DEFAULT 0,
+    [Level] int NOT NULL DEFAULT 0,
+    [DebitAssemblyOnly] int NOT NULL DEFAULT 0,
+    [WorkCentreID] bigint NOT NULL DEFAULT 0,
+    [UnitLength] decimal(18,6) NOT NULL DEFAULT 0,
+    [UnitWidth] decimal(18,6) NOT NULL DEFAULT 0,
+    [UnitCount] decimal(18,6) NOT NULL DEFAULT 0,
+    [SOHQuantity] decimal(18,6) NOT NULL DEFAULT 0,
+    [IsAddedProduct] int NOT NULL DEFAULT 0,
+    [ReplaceProductID] int NOT NULL DEFAULT 0,
+    [AppliedToSubJobID] bigint NOT NULL DEFAULT 0,
+    [ExpectedBinID] bigint NOT NULL DEFAULT 0,
+    [ExpectedQtyToPick] decimal(18,6) NOT NULL DEFAULT 0,
+    [ExpectedStockDate] datetime NULL,
+    [ReplenIsManual] int NOT NULL DEFAULT 0,
+    [ReplenishMethodID] bigint NOT NULL DEFAULT 0,
+    [WastagePercentApplied] decimal(18,6) NOT NULL DEFAULT 0,
+    [OriginalProductID] bigint NOT NULL DEFAULT 0,
+    [SubstituteProductColourObjectID] bigint NOT NULL DEFAULT 0,
+    [ApplyProductGrainOrientation] int NOT NULL DEFAULT 0,
+    [BOMProcessID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MFG_Job] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [JobNumber] nvarchar(255) NULL,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [BOMID] bigint NOT NULL DEFAULT 0,
+    [RoutingID] bigint NOT NULL DEFAULT 0,
+    [SpecialJobFlag] int NOT NULL DEFAULT 0,
+    [Quantity] float NOT NULL DEFAULT 0,
+    [OriginalQuantity] float NOT NULL DEFAULT 0,
+    [DateEntered] datetime NULL,
+    [JobDate] datetime NULL,
+    [DateRequired] datetime NULL,
+    [ScheduledStartDate] datetime NULL,
+    [ScheduledFinishDate] datetime NULL,
+    [DateCompleted] datetime NULL,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [FGWarehouseID] bigint NOT NULL DEFAULT 0,
+    [BudgetHours] float NOT NULL DEFAULT 0,
+    [BudgetAmount] float NOT NULL DEFAULT 0,
+    [ActualHours] float NOT NULL DEFAULT 0,
+    [ActualHoursEntered] float NOT NULL DEFAULT 0,
+    [LabourRate] float NOT NULL DEFAULT 0,
+    [ActualAmount] float NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [DebitMaterial] int NOT NULL DEFAULT 0,
+    [CreditFinishedGoods] int NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [OutstandingQuantity] float NOT NULL DEFAULT 0,
+    [CompletedQuantity] float NOT NULL DEFAULT 0,
+    [RunNumber] int NOT NULL DEFAULT 0,
+    [RunReference] nvarchar(255) NULL,
+    [Drawing] nvarchar(255) NULL,
+    [Notes] nvarchar(max) NULL,
+    [PrintVersion] int NOT NULL DEFAULT 0,
+    [SalesOrderLineID] bigint NOT NULL DEFAULT 0,
+    [TotalLabourCost] float NOT NULL DEFAULT 0,
+    [TotalOverheadCost] float NOT NULL DEFAULT 0,
+    [TotalMaterialCost] float NOT NULL DEFAULT 0,
+    [TotalExternalProcCost] float NOT NULL DEFAULT 0,
+    [LastCompletionDate] datetime NULL,
+    [ActivePickJobID] bigint NOT NULL DEFAULT 0,
+    [PickedQty] float NOT NULL DEFAULT 0,
+    [WorkCentreID] bigint NOT NULL DEFAULT 0,
+    [ParentJobID] bigint NOT NULL DEFAULT 0,
+    [TopMostJobID] bigint NOT NULL DEFAULT 0,
+    [ChassisID] bigint NOT NULL DEFAULT 0,
+    [ExternalJobID] bigint NOT NULL DEFAULT 0,
+    [RequestCompletion] int NOT NULL DEFAULT 0,
+    [RequestCompletionDate] datetime NULL,
+    [RequestCompletionUserID] bigint NOT NULL DEFAULT 0,
+    [UseParentWorkCentre] int NOT NULL DEFAULT 0,
+    [RequireDateRecalc] int NOT NULL DEFAULT 0,
+    [IsRunReleased] int NOT NULL DEFAULT 0,
+    [ProductionSequence] bigint NOT NULL DEFAULT 0,
+    [RunJobSequence] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MFG_JobScrap] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [JobID] bigint NOT NULL DEFAULT 0,
+    [ScrapDate] datetime NULL,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [Quantity] float NOT NULL DEFAULT 0,
+    [ReasonID] bigint NOT NULL DEFAULT 0,
+    [ReasonDesc] nvarchar(max) NULL,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [EmployeeID] bigint NOT NULL DEFAULT 0,
+    [DateEntered] datetime NULL
+)
+GO
+
+CREATE TABLE [MFG_JobVariance] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [JobID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [NewProductID] bigint NOT NULL DEFAULT 0,
+    [DateChanged] datetime NULL,
+    [Quantity] float NOT NULL DEFAULT 0,
+    [ReasonID] bigint NOT NULL DEFAULT 0,
+    [ReasonDesc] nvarchar(max) NULL,
+    [NewQuantity] float NOT NULL DEFAULT 0,
+    [DateRequired] datetime NULL,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [EmployeeID] bigint NOT NULL DEFAULT 0,
+    [PrintVersion] int NOT NULL DEFAULT 0,
+    [VariationType] int NOT NULL DEFAULT 0,
+    [AmountAllocated] float NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [VALLATRO_Formula] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [BaseQty] decimal(18,6) NOT NULL DEFAULT 0,
+    [UOMID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [UnavailableDates] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DateDayUnavail] datetime NULL,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [UnavailReasonID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+-- ---------------------------------------------------------------- E-mail and SMS (004_DBStructure; the server's e-mail and SMS tasks)
+
+CREATE TABLE [Email] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [EmailTypeID] bigint NOT NULL DEFAULT 0,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [ReferenceType] int NOT NULL DEFAULT 0,
+    [EmailAddress] nvarchar(255) NULL,
+    [IsDefault] int NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [EmailDocumentTemplate] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TemplateForID] bigint NOT NULL DEFAULT 0,
+    [TemplateName] nvarchar(100) NULL,
+    [ReceiverEmailTypeID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [CreateByID] bigint NOT NULL DEFAULT 0,
+    [CreateDate] datetime NULL,
+    [Sender] nvarchar(255) NULL,
+    [CC] nvarchar(max) NULL,
+    [BCC] nvarchar(max) NULL,
+    [ReplyTo] nvarchar(255) NULL,
+    [Subject] nvarchar(255) NULL,
+    [Note] nvarchar(max) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [Filename] nvarchar(255) NULL,
+    [SenderEmailTypeID] bigint NOT NULL DEFAULT 0,
+    [DefaultPath] nvarchar(255) NULL,
+    [ShowSaveAsDialog] int NOT NULL DEFAULT 0,
+    [TemplateUserID] bigint NOT NULL DEFAULT 0,
+    [UseSender] int NOT NULL DEFAULT 0,
+    [UseSenderCC] int NOT NULL DEFAULT 0,
+    [UseSenderBCC] int NOT NULL DEFAULT 0,
+    [SendAsOneEmail] int NOT NULL DEFAULT 0,
+    [TemplateContent_RTF] varbinary(max) NULL,
+    [TemplateContent_HTML] varbinary(max) NULL,
+    [TemplateContent_TXT] varbinary(max) NULL,
+    [SenderReferenceTypeID] bigint NOT NULL DEFAULT 0,
+    [ReceiverReferenceTypeID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [EmailLogHeader] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [RunningNo] nvarchar(50) NULL,
+    [RunningTypeID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [CreateByID] bigint NOT NULL DEFAULT 0,
+    [CreateDate] datetime NULL,
+    [Note] nvarchar(max) NULL,
+    [EmailMessage] nvarchar(max) NULL,
+    [EmailAndExportType] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [EmailLogLines] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [HeaderID] bigint NOT NULL,
+    [RefID] bigint NOT NULL DEFAULT 0,
+    [Subject] nvarchar(255) NULL,
+    [Sender] nvarchar(255) NULL,
+    [CC] nvarchar(max) NULL,
+    [BCC] nvarchar(max) NULL,
+    [TypeID] bigint NOT NULL DEFAULT 0,
+    [ReplyTo] nvarchar(255) NULL,
+    [RefNo] nvarchar(100) NULL,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [Emailbody] nvarchar(max) NULL,
+    [NumField1] decimal(18,6) NULL, [NumField2] decimal(18,6) NULL, [NumField3] decimal(18,6) NULL,
+    [TextField1] nvarchar(255) NULL, [TextField2] nvarchar(255) NULL, [TextField3] nvarchar(255) NULL,
+    [GroupID] bigint NOT NULL DEFAULT 0,
+    [GroupStatusID] bigint NOT NULL DEFAULT 0,
+    [ScheduleTime] datetime NULL,
+    [SendAsOneEmail] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [EmailLogLineAddress] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [EmailLogLineID] bigint NOT NULL,
+    [EmailAddress] nvarchar(255) NULL,
+    [StatusID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SMSTemplate] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TemplateForID] bigint NOT NULL DEFAULT 0,
+    [Message] nvarchar(max) NULL,
+    [ReceiverTelephoneTypeID] bigint NOT NULL DEFAULT 0,
+    [SMSSetupID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
 -- ---------------------------------------------------------------- Server sessions and queue (003_TalleRel, 004 clsServerQueue)
 
 CREATE TABLE [ServerQueue] (
@@ -755,4 +1534,116 @@ INSERT INTO [User] ([Username], [Name], [Password], [Active], [CreatedDateTime],
 VALUES ('admin', 'Administrator', 'BBKM9zAVz1oKMAv9cRG9qw==', 1, GETDATE(), GETDATE(), 1, '9ca7f4cd7e12d188dcc541b8af38e25e8273d1fddc5e3dfc738e64b07c365749', 0)
 INSERT INTO [UserCategory] ([UserName], [Category]) VALUES ('O4mvcSIfFFbRnGHjhL8sTA==', 1)
 INSERT INTO [SystemInfo] ([PasswordsUpdated], [PasswordsHashed]) VALUES (1, 1)
+GO
+
+-- Yes/No (clsYesNoVar finds each by NumField1) and the record lock types that the security,
+-- promotion and preference screens look up (by NumField1 or by ID, both the eRecordLockType value).
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('YESNO', 'Yes', 'Yes', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('YESNO', 'No', 'No', 0)
+SET IDENTITY_INSERT [Param] ON
+INSERT INTO [Param] ([ID], [Param], [Code], [Description], [NumField1]) VALUES (204, 'RECORD_LOCK_TYPE', '204', 'Promotion Price', 204)
+INSERT INTO [Param] ([ID], [Param], [Code], [Description], [NumField1]) VALUES (228, 'RECORD_LOCK_TYPE', '228', 'User', 228)
+INSERT INTO [Param] ([ID], [Param], [Code], [Description], [NumField1]) VALUES (229, 'RECORD_LOCK_TYPE', '229', 'User Group', 229)
+INSERT INTO [Param] ([ID], [Param], [Code], [Description], [NumField1]) VALUES (230, 'RECORD_LOCK_TYPE', '230', 'Function Group', 230)
+INSERT INTO [Param] ([ID], [Param], [Code], [Description], [NumField1]) VALUES (231, 'RECORD_LOCK_TYPE', '231', 'Function', 231)
+INSERT INTO [Param] ([ID], [Param], [Code], [Description], [NumField1]) VALUES (265, 'RECORD_LOCK_TYPE', '265', 'Client Preferences', 265)
+INSERT INTO [Param] ([ID], [Param], [Code], [Description], [NumField1]) VALUES (268, 'RECORD_LOCK_TYPE', '268', 'User Editable Client Preferences', 268)
+SET IDENTITY_INSERT [Param] OFF
+GO
+
+-- ---------------------------------------------------------------- Grid configurations of the listings and grids the jobs open
+-- A listing (AdvancedSearch.Listing) reads the rows named by its form's Name: column 0 is the ID
+-- it hands back, column 1 the code. Its filter is put around the query, so the columns it names
+-- (Active, RestrictWarehouses, DefaultID, ...) are in the query's result. %NAME% markers take the
+-- screen's SQLVariables. A ColWidth of 0 hides a column. The listbox form of a listing shares its rows.
+
+INSERT INTO [SQL_Statements] ([Name], [SQL_Statement], [Order_By], [Title]) VALUES ('frmUserListing',
+ 'SELECT [User].[ID], [User].[Username], [User].[Name], [User].[Email], [User].[MobilePhone], CASE WHEN [User].[PDAUserFlag] = 1 THEN ''Yes'' ELSE ''No'' END AS [PDAUserCode], [User].[Active], [User].[RestrictWarehouses] FROM [User]',
+ '[Username]', 'User')
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Position], [ColWidth]) VALUES ('frmUserListing', 'ID', 'ID', 0, 0)
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Position], [ColWidth]) VALUES ('frmUserListing', 'Username', 'Username', 1, 120)
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Position], [ColWidth]) VALUES ('frmUserListing', 'Name', 'Name', 2, 200)
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Position], [ColWidth]) VALUES ('frmUserListing', 'Email', 'Email', 3, 200)
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Position], [ColWidth]) VALUES ('frmUserListing', 'MobilePhone', 'Mobile', 4, 100)
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Position], [ColWidth]) VALUES ('frmUserListing', 'PDAUserCode', 'PDA User', 5, 70)
+
+INSERT INTO [SQL_Statements] ([Name], [SQL_Statement], [Order_By], [Title]) VALUES ('frmUserGroupListing',
+ 'SELECT [UserGroup].[ID], [UserGroup].[Code], [UserGroup].[Description], [UserGroup].[Active] FROM [UserGroup]', '[Code]', 'User Group')
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Position], [ColWidth]) VALUES ('frmUserGroupListing', 'ID', 'ID', 0, 0)
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Position], [ColWidth]) VALUES ('frmUserGroupListing', 'Code', 'Code', 1, 120)
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Position], [ColWidth]) VALUES ('frmUserGroupListing', 'Description', 'Description', 2, 300)
+
+INSERT INTO [SQL_Statements] ([Name], [SQL_Statement], [Order_By], [Title]) VALUES ('frmFunctionGroupListing',
+ 'SELECT [FunctionGroup].[ID], [FunctionGroup].[Code], [FunctionGroup].[Description], [FunctionGroup].[Active] FROM [FunctionGroup] WHERE [FunctionGroup].[IsWebGroup] = 0', '[Code]', 'Function Group')
+INSERT INTO [SQL_Statements] ([Name], [SQL_Statement], [Order_By], [Title]) VALUES ('frmWebFunctionGroupListing',
+ 'SELECT [FunctionGroup].[ID], [FunctionGroup].[Code], [FunctionGroup].[Description], [FunctionGroup].[Active] FROM [FunctionGroup] WHERE [FunctionGroup].[IsWebGroup] = 1', '[Code]', 'Web Function Group')
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Position], [ColWidth]) VALUES ('frmFunctionGroupListing', 'ID', 'ID', 0, 0)
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Position], [ColWidth]) VALUES ('frmFunctionGroupListing', 'Code', 'Code', 1, 120)
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Position], [ColWidth]) VALUES ('frmFunctionGroupListing', 'Description', 'Description', 2, 300)
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Position], [ColWidth]) SELECT 'frmWebFunctionGroupListing', [DBFieldName], [HeaderText], [Position], [ColWidth] FROM [GridInfo] WHERE [Name] = 'frmFunctionGroupListing'
+
+INSERT INTO [SQL_Statements] ([Name], [SQL_Statement], [Order_By], [Title]) VALUES ('frmFunctionListing',
+ 'SELECT * FROM (SELECT [Function].[ID], [Function].[Code], [Function].[Description], ISNULL([Parent].[Code], '''') AS [ParentCode], [Function].[Type], [Function].[SortingPosition] FROM [Function] LEFT JOIN [Function] AS [Parent] ON [Parent].[ID] = [Function].[ParentID]) AS [Functions]',
+ '[Code]', 'Function')
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Position], [ColWidth]) VALUES ('frmFunctionListing', 'ID', 'ID', 0, 0)
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Position], [ColWidth]) VALUES ('frmFunctionListing', 'Code', 'Code', 1, 180)
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Position], [ColWidth]) VALUES ('frmFunctionListing', 'Description', 'Description', 2, 250)
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Position], [ColWidth]) VALUES ('frmFunctionListing', 'ParentCode', 'Parent', 3, 150)
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Position], [ColWidth], [Alignment]) VALUES ('frmFunctionListing', 'Type', 'Type', 4, 50, 1)
+
+INSERT INTO [SQL_Statements] ([Name], [SQL_Statement], [Order_By], [Title]) VALUES ('frmProductPriceLevelsListing',
+ 'SELECT * FROM (SELECT [PriceLevel].[ID], [PriceLevel].[Code], [PriceLevel].[Description], [ProductPriceLevel].[Price], [ProductPriceLevel].[Price] AS [PriceIncGST], [ProductPriceLevel].[EffectiveDate], [ProductPriceLevel].[ProductID], [ProductPriceLevel].[UOMID], [ProductPriceLevel].[ID] AS [ProductPriceLevelID] FROM [ProductPriceLevel] INNER JOIN [PriceLevel] ON [PriceLevel].[ID] = [ProductPriceLevel].[PriceLevelID]) AS [ProductPriceLevels] %GenerateWhere%',
+ '[Code]', 'Product Price Levels')
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Position], [ColWidth]) VALUES ('frmProductPriceLevelsListing', 'ID', 'ID', 0, 0)
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Position], [ColWidth]) VALUES ('frmProductPriceLevelsListing', 'Code', 'Price Level', 1, 100)
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Position], [ColWidth]) VALUES ('frmProductPriceLevelsListing', 'Description', 'Description', 2, 200)
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Format], [Position], [ColWidth], [Alignment]) VALUES ('frmProductPriceLevelsListing', 'Price', 'Price', '#,##0.00####', 3, 90, 1)
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Format], [Position], [ColWidth], [Alignment]) VALUES ('frmProductPriceLevelsListing', 'PriceIncGST', 'Price inc. GST', '#,##0.00####', 4, 90, 1)
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Format], [Position], [ColWidth]) VALUES ('frmProductPriceLevelsListing', 'EffectiveDate', 'Effective Date', 'dd/MM/yyyy', 5, 90)
+
+INSERT INTO [SQL_Statements] ([Name], [SQL_Statement], [Order_By], [Title]) VALUES ('frmClientPrefValuesListing',
+ 'SELECT [CP].[ID], [CP].[FieldName], ISNULL([GRP].[Code], '''') AS [GroupNameCode], ISNULL([P].[Description], '''') AS [Description], [CP].[DefaultID], [CP].[DefaultCode], [CP].[DefaultDesc], [CP].[Hide], [CP].[Mandatory] FROM [ClientPreferences] AS [CP] LEFT JOIN [Param] AS [P] ON [P].[Param] = ''CLIENT_PREFERENCES_FIELDS'' AND [P].[Code] = [CP].[FieldName] LEFT JOIN [Param] AS [GRP] ON [GRP].[Param] = ''CLIENT_PREFERENCES_GROUPNAME'' AND [GRP].[ID] = [CP].[GroupNameID]',
+ '[GroupNameCode], [FieldName]', 'Client Pref Values')
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Position], [ColWidth]) VALUES ('frmClientPrefValuesListing', 'ID', 'ID', 0, 0)
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Position], [ColWidth]) VALUES ('frmClientPrefValuesListing', 'FieldName', 'Preference', 1, 200)
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Position], [ColWidth]) VALUES ('frmClientPrefValuesListing', 'GroupNameCode', 'Group', 2, 120)
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Position], [ColWidth]) VALUES ('frmClientPrefValuesListing', 'Description', 'Description', 3, 250)
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Position], [ColWidth]) VALUES ('frmClientPrefValuesListing', 'DefaultCode', 'Value', 4, 120)
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Position], [ColWidth]) VALUES ('frmClientPrefValuesListing', 'DefaultDesc', 'Value Description', 5, 200)
+GO
+
+-- The listbox forms of the listings above.
+INSERT INTO [SQL_Statements] ([Name], [SQL_Statement], [Order_By], [Title])
+ SELECT REPLACE([Name], 'Listing', 'Listbox'), [SQL_Statement], [Order_By], [Title] FROM [SQL_Statements] WHERE [Name] LIKE 'frm%Listing'
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Format], [Position], [ColWidth], [Alignment])
+ SELECT REPLACE([Name], 'Listing', 'Listbox'), [DBFieldName], [HeaderText], [Format], [Position], [ColWidth], [Alignment] FROM [GridInfo] WHERE [Name] LIKE 'frm%Listing'
+GO
+
+-- frmUser's warehouse restrictions (%UserID% is the user shown; a new line has WarehouseID 0).
+INSERT INTO [SQL_Statements] ([Name], [SQL_Statement], [Order_By]) VALUES ('grdUserWarehouse',
+ 'SELECT [UserWarehouse].[ID], [UserWarehouse].[UserID], [UserWarehouse].[WarehouseID], [UserWarehouse].[WarehouseID] AS [OrigWarehouseID], [WMS_Warehouse].[Code] AS [WarehouseCode], [WMS_Warehouse].[Description] AS [WarehouseDesc] FROM [UserWarehouse] LEFT JOIN [WMS_Warehouse] ON [WMS_Warehouse].[ID] = [UserWarehouse].[WarehouseID] WHERE [UserWarehouse].[UserID] = %UserID%',
+ '[WarehouseCode]')
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Position], [ColWidth]) VALUES ('grdUserWarehouse', 'WarehouseCode', 'Warehouse', 0, 90)
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Position], [ColWidth], [ReadonlyFlag]) VALUES ('grdUserWarehouse', 'WarehouseDesc', 'Description', 1, 180, 1)
+
+-- frmProductPriceLevels' price level selection: Level is the level's place (from 1) among the
+-- active levels in the order clsPriceLevel.GetPriceLevels gives them.
+INSERT INTO [SQL_Statements] ([Name], [SQL_Statement], [Order_By]) VALUES ('grdProductPriceLevelSelection',
+ 'SELECT 0 AS [Selected], (SELECT COUNT(*) FROM [PriceLevel] AS [Before] WHERE [Before].[Active] = 1 AND ([Before].[DiscountLevel] < [PriceLevel].[DiscountLevel] OR ([Before].[DiscountLevel] = [PriceLevel].[DiscountLevel] AND [Before].[ID] <= [PriceLevel].[ID]))) AS [Level], [PriceLevel].[ID], [PriceLevel].[Code], [PriceLevel].[Description], [PriceLevel].[DiscountLevel], [PriceLevel].[DefaultDiscount], [PriceLevel].[MarkUpPercent], [PriceLevel].[MarkUpPercent] AS [OriginalMarkup] FROM [PriceLevel] WHERE [PriceLevel].[Active] = 1',
+ '[DiscountLevel], [ID]')
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Position], [ColWidth]) VALUES ('grdProductPriceLevelSelection', 'Selected', 'Select', 0, 45)
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Position], [ColWidth], [ReadonlyFlag]) VALUES ('grdProductPriceLevelSelection', 'Code', 'Price Level', 1, 90, 1)
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Position], [ColWidth], [ReadonlyFlag]) VALUES ('grdProductPriceLevelSelection', 'Description', 'Description', 2, 150, 1)
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Format], [Position], [ColWidth], [Alignment], [ReadonlyFlag]) VALUES ('grdProductPriceLevelSelection', 'DefaultDiscount', 'Discount %', '0.00', 3, 70, 1, 1)
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Format], [Position], [ColWidth], [Alignment], [ReadonlyFlag]) VALUES ('grdProductPriceLevelSelection', 'MarkUpPercent', 'Mark Up %', '0.00', 4, 70, 1, 1)
+
+-- The change log of a pricing header (clsPricingAuditLog.SetGrid / RefreshGridData fill %OuterWhere%).
+INSERT INTO [SQL_Statements] ([Name], [SQL_Statement], [Order_By]) VALUES ('grdPricingAuditLog_Listing',
+ 'SELECT * FROM (SELECT [PricingAuditLog].[ID], [PricingAuditLog].[PricingHeaderID], [PricingAuditLog].[PricingCodeID], [PricingAuditLog].[EffectiveDate], [PricingAuditLog].[UserID], [PricingAuditLog].[ChangeDate], [PricingAuditLog].[SourceIPAddress], [PricingAuditLog].[SourcePCName], [PricingAuditLog].[LangID], [PricingAuditLog].[Description], [User].[Username] AS [UserName] FROM [PricingAuditLog] LEFT JOIN [User] ON [User].[ID] = [PricingAuditLog].[UserID]) AS [PricingAuditLog] %OuterWhere%',
+ '[ChangeDate] DESC')
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Format], [Position], [ColWidth]) VALUES ('grdPricingAuditLog_Listing', 'ChangeDate', 'Changed', 'dd/MM/yyyy HH:mm', 0, 110)
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Position], [ColWidth]) VALUES ('grdPricingAuditLog_Listing', 'UserName', 'User', 1, 90)
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Format], [Position], [ColWidth]) VALUES ('grdPricingAuditLog_Listing', 'EffectiveDate', 'Effective Date', 'dd/MM/yyyy', 2, 90)
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Position], [ColWidth]) VALUES ('grdPricingAuditLog_Listing', 'Description', 'Change', 3, 300)
+INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Position], [ColWidth]) VALUES ('grdPricingAuditLog_Listing', 'SourcePCName', 'Computer', 4, 100)
 GO

@@ -129,9 +129,9 @@ Public Class clsBOMProcess
         Dim dtsResult As DataSet = Nothing
         Try
             Dim sSQL As String = " SELECT [MFG_BOMProcess].* "
-            sSQL &= ", [Product].[Code] AS [ProductCode], [Product].[Description] AS [ProductDesc], [Product].[ShortDescription] AS [ProductShortDesc] "
+            sSQL &= ", [Product].[Code] AS [ProductCode], [Product].[LongDescription] AS [ProductDesc], [Product].[ShortDescription] AS [ProductShortDesc] "
             sSQL &= ", ISNULL([Product].[MakeItem],0) AS [MakeItem], ISNULL([Product].[BuyItem],0) AS [BuyItem], ISNULL([Product].[NonInventoryItem],0) AS [NonInventoryItem] "
-            sSQL &= ", ISNULL([Product].[WastagePercent],0) AS [ProductWastagePercent] "
+            sSQL &= ", ISNULL([Product].[Wastage],0) AS [ProductWastagePercent] "
             sSQL &= ", [ProdAltUOM].[Code] AS [UOMCode], [ProdAltUOM].[Description] AS [UOMDesc] "
             sSQL &= ", [MFG_WorkCentre].[Code] AS [WorkCentreCode], [MFG_WorkCentre].[Description] AS [WorkCentreDesc] "
             sSQL &= ", " & If(bIsAddedBOM, 1, 0) & " AS [IsAddedBOM] "

@@ -142,7 +142,7 @@ Partial Public Class clsBatchCard
     ''' code; sCondition (" WHERE ...") names the card's columns through BC.
     ''' </summary>
     Public Shared Function GetSQL_VALLATRO_BatchCard(ByVal typConnection As IConnectionVars, Optional ByVal sCondition As String = "") As String
-        Dim sSQL As String = " SELECT BC.*, PRD.[Code] AS [_ProductCode], PRD.[Description] AS [_ProductDesc], PRD.[ShortDescription] AS [_ProductShortDesc], UOM.[Code] AS [_UOMCode] "
+        Dim sSQL As String = " SELECT BC.*, PRD.[Code] AS [_ProductCode], PRD.[LongDescription] AS [_ProductDesc], PRD.[ShortDescription] AS [_ProductShortDesc], UOM.[Code] AS [_UOMCode] "
         sSQL &= " FROM [VALLATRO_BatchCard] BC "
         sSQL &= " LEFT JOIN [Product] PRD ON PRD.[ID] = BC.[ProductID] "
         sSQL &= " LEFT JOIN [ProdAltUOM] UOM ON UOM.[ID] = BC.[UOMID] "
@@ -162,16 +162,7 @@ Partial Public Class clsBatchCard
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 Case TrueFalseErrorType.False
-                    Dim dtrRow As DataRow = dtsDataset.Tables(0).Rows(0)
-                    For Each dtcColumn As DataColumn In dtrRow.Table.Columns
-                        Dim prpField As System.Reflection.PropertyInfo = GetType(cls_VALLATRO_BatchCard).GetProperty(dtcColumn.ColumnName)
-                        If prpField Is Nothing OrElse Not prpField.CanWrite OrElse IsDBNull(dtrRow(dtcColumn)) Then Continue For
-                        If prpField.PropertyType.IsEnum Then
-                            prpField.SetValue(typBatchCard, [Enum].ToObject(prpField.PropertyType, CInt(dtrRow(dtcColumn))))
-                        ElseIf prpField.PropertyType.IsPrimitive OrElse prpField.PropertyType Is GetType(String) OrElse prpField.PropertyType Is GetType(Date) OrElse prpField.PropertyType Is GetType(Decimal) Then
-                            prpField.SetValue(typBatchCard, Convert.ChangeType(dtrRow(dtcColumn), prpField.PropertyType, Globalization.CultureInfo.InvariantCulture))
-                        End If
-                    Next
+                    typBatchCard = Populate_VALLATRO_BatchCard(dtsDataset, typConnection, 0)
                     typBatchCard._OrigStatusID = typBatchCard.StatusID
                     typBatchCard._OrigWarehouseID = typBatchCard.WarehouseID
                     typBatchCard._OldQuantity = CDec(typBatchCard.Quantity)
@@ -192,6 +183,41 @@ Partial Public Class clsBatchCard
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
         Return typBatchCard
+    End Function
+
+    ''' <summary>
+    ''' Row lRow of a batch card select (GetSQL_VALLATRO_BatchCard): every column the entity holds
+    ''' under the same name (NULLs leave the defaults).
+    ''' </summary>
+    Public Shared Function Populate_VALLATRO_BatchCard(ByVal dtsDataset As DataSet, ByVal typConnection As IConnectionVars, Optional ByVal lRow As Long = 0) As cls_VALLATRO_BatchCard
+        Dim typBatchCard As New cls_VALLATRO_BatchCard
+        Try
+            Dim dtrRow As DataRow = dtsDataset.Tables(0).Rows(CInt(lRow))
+            For Each dtcColumn As DataColumn In dtrRow.Table.Columns
+                Dim prpField As System.Reflection.PropertyInfo = GetType(cls_VALLATRO_BatchCard).GetProperty(dtcColumn.ColumnName)
+                If prpField Is Nothing OrElse Not prpField.CanWrite OrElse IsDBNull(dtrRow(dtcColumn)) Then Continue For
+                If prpField.PropertyType.IsEnum Then
+                    prpField.SetValue(typBatchCard, [Enum].ToObject(prpField.PropertyType, CInt(dtrRow(dtcColumn))))
+                ElseIf prpField.PropertyType.IsPrimitive OrElse prpField.PropertyType Is GetType(String) OrElse prpField.PropertyType Is GetType(Date) OrElse prpField.PropertyType Is GetType(Decimal) Then
+                    prpField.SetValue(typBatchCard, Convert.ChangeType(dtrRow(dtcColumn), prpField.PropertyType, Globalization.CultureInfo.InvariantCulture))
+                End If
+            Next
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return typBatchCard
+    End Function
+
+    ''' <summary>
+    ''' Resets the parent and top-most batch card of cards whose parent or top-most card no longer
+    ''' exists to 0.
+    ''' </summary>
+    Public Shared Function GetSQL_CorrectOrphanedBatchCard(ByVal typConnection As IConnectionVars) As String
+        Dim sSQL As String = " UPDATE VALLATRO_BatchCard SET ParentBatchCardID = 0 FROM VALLATRO_BatchCard BC " & vbCrLf
+        sSQL &= " WHERE BC.ParentBatchCardID > 0 AND NOT EXISTS (SELECT ID FROM VALLATRO_BatchCard WHERE VALLATRO_BatchCard.ID = BC.ParentBatchCardID) " & vbCrLf
+        sSQL &= " UPDATE VALLATRO_BatchCard SET TopMostBatchCardID = 0 FROM VALLATRO_BatchCard BC " & vbCrLf
+        sSQL &= " WHERE BC.TopMostBatchCardID > 0 AND NOT EXISTS (SELECT ID FROM VALLATRO_BatchCard WHERE VALLATRO_BatchCard.ID = BC.TopMostBatchCardID) " & vbCrLf
+        Return sSQL
     End Function
 
     ''' <summary>

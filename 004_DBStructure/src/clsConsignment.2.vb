@@ -640,11 +640,7 @@ Partial Public Class clsConsignment
             ' deliveries.
             Dim bUpdateCurrentLocation As Boolean = (clsTMS_Manifest.GetManifestStatus(lManifestID, sManifestStatus, typConnection) = clsTMS_Manifest.GetManifestStatusID(e_ManifestStatus.LIVE, typConnection))
 
-            bOK = clsTMS_Manifest.SetConsignmentToManifest(lPickupID:=0, lstConsignLinePlanningIDs:=lstLinkedConsignmentPlanningIDs, lManifestID:=lManifestID, iPalletsReturned:=0,
-                                                           eManifestType:=e_ManifestType.PICKUP, typTrackParams:=New clsTrackingParams(typConnectionVars:=typConnection), typConnection:=typConnection,
-                                                           UpdateManifestCurrentLocation:=True,
-                                                           lDriverID:=0,
-                                                           bIsNoteFromBarcode:=False, bDisregardTrackingStatus:=False, lServiceVariationID:=0)
+            bOK = clsTMS_Manifest.SetConsignmentToManifest(0, lstLinkedConsignmentPlanningIDs, lManifestID, 0, e_ManifestType.PICKUP, New clsTrackingParams(typConnectionVars:=typConnection), typConnection, True)
 
             ' Added event creation
             clsEvent.CreateAddToManifestEvents(lManifestID, typConsignment.ID, 0, lstLinkedConsignmentPlanningIDs, e_ManifestType.PICKUP, typConnection, True)

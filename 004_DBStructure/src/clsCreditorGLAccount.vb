@@ -294,7 +294,7 @@ Public Shared Function GetCreditorGLAccounts(ByVal lCreditorID As Long, ByVal ty
         strSQL = GetSQL_CreditorGLAccount(typConnection, " WHERE CreditorID = " & lCreditorID)
         Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(strSQL)
         Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
-            Case TrueFalseErrorType.True
+            Case TrueFalseErrorType.False
                 Dim dtbDatatable As DataTable = dtsDataset.Tables(0)
                 ' The array is still empty, so Preserve keeps nothing; 4 rows give indexes 0 to 3.
                 ReDim Preserve typCreditorGLAccounts(dtbDatatable.Rows.Count - 1)

@@ -439,7 +439,7 @@ Public Class clsCreditorInvoice
 
             sSql = sSql & " FROM PurchaseOrder "
 
-            sSql = sSql & " INNER JOIN WMS_StockDistribution ON WMS_StockDistribution.DocumentID = PurchaseOrder.ID AND WMS_StockDistribution.DocumentType = " & e_Stock_Distribution_Doc_Type.PO
+            sSql = sSql & " INNER JOIN WMS_StockDistribution ON WMS_StockDistribution.DocumentID = PurchaseOrder.ID AND WMS_StockDistribution.DocumentType = " & eStockDistributionType.PurchaseOrderReceived
 
             sSql = sSql & " WHERE PurchaseOrder.InvoiceID = " & lInvoiceID
 
@@ -1223,7 +1223,7 @@ Public Class clsCreditorInvoice
 
             sSQL = sSQL & " UPDATE WMS_StockDistribution SET NeedsRedistributionFlag = " & YesNoType.True
             sSQL = sSQL & " FROM PurchaseOrder "
-            sSQL = sSQL & " INNER JOIN WMS_StockDistribution ON WMS_StockDistribution.DocumentID = PurchaseOrder.ID AND WMS_StockDistribution.DocumentType = " & e_Stock_Distribution_Doc_Type.PO
+            sSQL = sSQL & " INNER JOIN WMS_StockDistribution ON WMS_StockDistribution.DocumentID = PurchaseOrder.ID AND WMS_StockDistribution.DocumentType = " & eStockDistributionType.PurchaseOrderReceived
             If typInvoice.PurchaseOrderID > 0 Then
                 sSQL = sSQL & " WHERE PurchaseOrder.ID = " & typInvoice.PurchaseOrderID & vbNewLine
             Else

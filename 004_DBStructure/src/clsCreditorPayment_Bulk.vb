@@ -579,11 +579,11 @@ Public Class clsCreditorPayment_Bulk
             Dim sWhere As String = ""
 
             If _lCreditorDocTypeID_Invoice = Nothing Then
-                _lCreditorDocTypeID_Invoice = typConnection.prmParameters.GetParamID("DOCUMENT_REF_TYPE", s_Param, 8)
-                _lCreditorDocTypeID_CreditorPayment = typConnection.prmParameters.GetParamID("DOCUMENT_REF_TYPE", s_Param, 7)
-                _lCreditorDocTypeID_UnAllocatedPayment = typConnection.prmParameters.GetParamID("DOCUMENT_REF_TYPE", s_Param, 9)
-                _lCreditorDocTypeID_CreditorJournal = typConnection.prmParameters.GetParamID("DOCUMENT_REF_TYPE", s_Param, 11)
-                _lCreditorDocTypeID_InitialLoad = typConnection.prmParameters.GetParamID("DOCUMENT_REF_TYPE", s_Param, 14)
+                _lCreditorDocTypeID_Invoice = typConnection.prmParameters.GetParamID("DOCUMENT_REF_TYPE", SearchParam_Types.Financials, 8)
+                _lCreditorDocTypeID_CreditorPayment = typConnection.prmParameters.GetParamID("DOCUMENT_REF_TYPE", SearchParam_Types.Financials, 7)
+                _lCreditorDocTypeID_UnAllocatedPayment = typConnection.prmParameters.GetParamID("DOCUMENT_REF_TYPE", SearchParam_Types.Financials, 9)
+                _lCreditorDocTypeID_CreditorJournal = typConnection.prmParameters.GetParamID("DOCUMENT_REF_TYPE", SearchParam_Types.Financials, 11)
+                _lCreditorDocTypeID_InitialLoad = typConnection.prmParameters.GetParamID("DOCUMENT_REF_TYPE", SearchParam_Types.Financials, 14)
             End If
 
             sWhere += " WHERE " & vbNewLine

@@ -381,7 +381,7 @@ Public Class clsDistributions_DebtorJournal
 			' the journals being posted.
 			If clsGL_CalendarFunction.GetGLPeriodID(Now, typPeriod, True, typConnection, eGLPeriodStatusField.Debtors) = False Then Return typJournalHeader
 
-			lJournalTypeID = typConnection.prmParameters.GetParamID("JOURNAL_TYPE", SearchParam_Types.Financials, DBStructure.eModule_FinancialJournalTypes.DebtorJournal, SearchParam_SortByTypes.Description)
+			lJournalTypeID = typConnection.prmParameters.GetParamID("JOURNAL_TYPE", SearchParam_Types.Financials, eJournalType.DebtorsJournal, SearchParam_SortByTypes.Description)
 			If lJournalTypeID < 1 Then Return typJournalHeader
 			lJournalReviewProcessStatusID = typConnection.prmParameters.GetParamID("JOURNAL_REVIEW_PROCESS_STATUS", SearchParam_Types.Financials, eJournalReviewProcessStatus.Approved, SearchParam_SortByTypes.Description)
 			If lJournalReviewProcessStatusID < 1 Then Return typJournalHeader

@@ -74,7 +74,7 @@ Public Class clsDistributions_Depreciation
         Try
             ' Reset first so the caller sees 0 whenever no journal header is inserted.
             lPreviewJournalHeaderID = 0
-            lDocTypeID = typConnection.prmParameters.GetParamID("DOCUMENT_REF_TYPE", 5, LANTAVIA.Entities.SystemDocument.eDocumentType.AssetBookDepreciation, 6)
+            lDocTypeID = typConnection.prmParameters.GetParamID("DOCUMENT_REF_TYPE", 5, eDocumentReferenceType.AssetDepreciation, 6)
 
             If bHasSummary = True Then
                 ' With a summary, the last row of the view is the summary and is left out of the
@@ -247,7 +247,7 @@ Public Class clsDistributions_Depreciation
             sqlStr &= " WHERE JournalHeaderID = " & typJournal.ID
 
             Dim dst As DataSet = typConnection.dbcConnector.GetDataSet(sqlStr)
-            If typConnection.dbcConnector.DatasetIsEmpty(dst) = LANTAVIA.Enums.CommonConstants.ERROR_EXIST Then
+            If typConnection.dbcConnector.DatasetIsEmpty(dst) = TrueFalseErrorType.Error Then
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException)
                 Return False
             End If

@@ -286,7 +286,7 @@ Partial Public Class clsInvoice
                                     .NumField4 = 0
                                     .NumField5 = 0
                                     .NumField6 = 0
-                                    .NumField7 = eInvoiceLineType.AdminFee
+                                    .NumField7 = clsEnums.enumInvLineTypes.AdminFee
                                     .NumField8 = invoice.CustID
                                     .DateField1 = Now
                                     .DateField2 = Now
@@ -373,7 +373,7 @@ Partial Public Class clsInvoice
                                     .NumField5 = 0
                                     .NumField6 = 0
                                     .NumField8 = invoice.CustID
-                                    .NumField7 = eInvoiceLineType.InvoiceMinimumCharge
+                                    .NumField7 = clsEnums.enumInvLineTypes.InvoiceMinimumCharge
                                     .DateField1 = Now
                                     .DateField2 = Now
                                 End With

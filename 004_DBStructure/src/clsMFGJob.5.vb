@@ -432,7 +432,7 @@ Partial Public Class clsMFGJob
                         ' The variance quantity is added unchanged, so this lowers the part
                         ' only when that quantity is negative. A product not yet listed gets a
                         ' new row holding just that quantity.
-                        Case JobVariationType.xBOMDelete
+                        Case eMFGJobVariationType.CompVariations
                             dtvParts.RowFilter = "ProductID = " & .ProductID
                             If dtvParts.Count = 0 Then
                                 drwData = dtvParts.Table.NewRow
@@ -460,7 +460,7 @@ Partial Public Class clsMFGJob
                         ' Works as a swap: the quantity is taken off ProductID and the same
                         ' quantity is put on NewProductID. For example, 4 moves 4 units from
                         ' the old product to the new one.
-                        Case JobVariationType.xBOMAdd
+                        Case eMFGJobVariationType.Substitutions
                             dtvParts.RowFilter = "ProductID = " & .ProductID
                             If dtvParts.Count = 0 Then
                                 drwData = dtvParts.Table.NewRow

@@ -494,9 +494,9 @@ Partial Public Class clsMFGJob
         Dim lPlanStatus As Long
         ' These lookups sit outside the Try, so a failure here reaches the caller instead of
         ' the handler.
-        lITodoStatus = clsParamVar.GetID(_typConnection, "MFG_JOB_STATUS", JobStatus.Todo, ReturnTypes.NumField1, False)
-        lInProdStatus = clsParamVar.GetID(_typConnection, "MFG_JOB_STATUS", JobStatus.InProduction, ReturnTypes.NumField1, False)
-        lPlanStatus = clsParamVar.GetID(_typConnection, "MFG_JOB_STATUS", JobStatus.Planning, ReturnTypes.NumField1, False)
+        lITodoStatus = clsParamVar.GetID(_typConnection, "MFG_JOB_STATUS", eMFGJobStatus.Entered, ReturnTypes.NumField1, False)
+        lInProdStatus = clsParamVar.GetID(_typConnection, "MFG_JOB_STATUS", eMFGJobStatus.InProgress, ReturnTypes.NumField1, False)
+        lPlanStatus = clsParamVar.GetID(_typConnection, "MFG_JOB_STATUS", eMFGJobStatus.Scheduled, ReturnTypes.NumField1, False)
 
         Try
 

@@ -737,6 +737,27 @@ Partial Public Class clsMFGJob
     End Function
 
     ''' <summary>
+    ''' The job select; sCondition (" WHERE ...") is appended as is.
+    ''' </summary>
+    Public Shared Function GetSQL_MFG_Job(ByVal sCondition As String, ByVal typConnection As IConnectionVars) As String
+        Return " SELECT * FROM [MFG_Job] " & sCondition
+    End Function
+
+    ''' <summary>
+    ''' True when a put-away (WMS_PutAway.MfgJobID) has been made for the job.
+    ''' </summary>
+    Public Function IsJobInPutaway(ByVal lJobID As Long) As Boolean
+        Dim dtsDataset As DataSet = _dbcConnector.GetDataSet(" SELECT TOP 1 [ID] FROM [WMS_PutAway] WHERE [MfgJobID] = " & lJobID)
+        Select Case _dbcConnector.DatasetIsEmpty(dtsDataset)
+            Case TrueFalseErrorType.Error
+                _chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, _dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+            Case TrueFalseErrorType.False
+                Return True
+        End Select
+        Return False
+    End Function
+
+    ''' <summary>
     ''' Takes a job's commitments off as last stored (_Previous fields) and puts them on again as it
     ''' stands, in the caller's transaction.
     ''' </summary>

@@ -1043,7 +1043,7 @@ Public Class clsMasterBatch
 
             ' The formula's default procedure is needed only if a new master batch is created
             ' below.
-            Dim typProcedure As cls_VALLATRO_Procedure = clsProcedure.GetVALLATRO_Procedure_Cached("WHERE FormulaID = " & typBatchCard.FormulaID & " AND DefaultEntry = " & EnumIntBoolean.TRUE, typConnection, False)
+            Dim typProcedure As cls_VALLATRO_Procedure = clsProcedure.GetVALLATRO_Procedure_Cached("WHERE FormulaID = " & typBatchCard.FormulaID & " AND DefaultEntry = " & YesNoType.Yes, typConnection, False)
 
             dcmQty = CDec(typBatchCard.Quantity)
             dcmCurrQty = dcmQty
@@ -2117,7 +2117,7 @@ Public Class clsMasterBatch
             End If
 
             ' Check lock on the master batch
-            If clsRecordLock.CheckLock(CLng(Val(typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", SearchParam_Types.Code_EqualTo, EnumParams.FORM_MASTER_BATCH, SearchParam_SortByTypes.ID))), lMasterBatchID, False,
+            If clsRecordLock.CheckLock(CLng(Val(typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", SearchParam_Types.Code_EqualTo, "FORM_MASTER_BATCH", SearchParam_SortByTypes.ID))), lMasterBatchID, False,
                                        typConnection, sLockedUser) <> TrueFalseErrorType.TrueFalse_FALSE Then
 
                 ' Reached for any CheckLock result other than not locked, including an error.
@@ -2253,7 +2253,7 @@ Public Class clsMasterBatch
 
 
             ' Check lock on the master batch
-            If clsRecordLock.CheckLock(CLng(Val(typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", SearchParam_Types.Code_EqualTo, EnumParams.FORM_MASTER_BATCH, SearchParam_SortByTypes.ID))), lMasterBatchID, False,
+            If clsRecordLock.CheckLock(CLng(Val(typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", SearchParam_Types.Code_EqualTo, "FORM_MASTER_BATCH", SearchParam_SortByTypes.ID))), lMasterBatchID, False,
                                        typConnection, sLockedUser) <> TrueFalseErrorType.TrueFalse_FALSE Then
 
                 typConnection.chlHandler.MLMsg_Handler("clsMasterBatch_3", MsgBoxStyle.Exclamation, sLockedUser)

@@ -829,7 +829,7 @@ Public Class clsMasterBatchPlanning
                         If FillFormulaWorkCentres.ContainsKey(typFMWCItem.FormulaID) Then
                             Dim gllWorkCentres As List(Of cls_VALLATRO_FMWorkCentre)
                             Dim bFound As Boolean = False
-                            gllWorkCentres = FillFormulaWorkCentres(typFMWCItem.FormulaID)
+                            gllWorkCentres = FillFormulaWorkCentres.Item(typFMWCItem.FormulaID)
                             For Each typChkFMWC As cls_VALLATRO_FMWorkCentre In gllWorkCentres
                                 If typFMWCItem.WorkCentreID = typChkFMWC.WorkCentreID Then
                                     bFound = True

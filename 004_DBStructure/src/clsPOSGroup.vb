@@ -519,11 +519,11 @@ Public Class clsPOSGroup
             ' The machine is identified by Environment.MachineName, so results differ per terminal
             ' for the same employee and screen.
             sSQL.AppendLine("WHERE	PSTGM.MachineName = " & typConnection.dbcConnector.Str2SQL(Environment.MachineName.ToString))
-            sSQL.AppendLine("AND PSTGM.Active = " & eActive.Active)
+            sSQL.AppendLine("AND PSTGM.Active = " & YesNoType.Yes)
             sSQL.AppendLine("AND PGS.POSScreenID = " & lPOSScreenID.ToString)
 
             If lEmployeeID = 0 Then
-                sSQL.AppendLine("AND PEG.NotLoggedInGroup = " & eActive.Active)
+                sSQL.AppendLine("AND PEG.NotLoggedInGroup = " & YesNoType.Yes)
             Else
                 sSQL.AppendLine("AND PEGE.EmployeeID = " & lEmployeeID)
             End If
@@ -566,11 +566,11 @@ Public Class clsPOSGroup
             sSQL.AppendLine("INNER JOIN POSEmployeeGroup PEG ON PEG.ID = PEGF.POSEmployeeGroupID")
             sSQL.AppendLine("LEFT JOIN POSEmployeeGroupEmployee PEGE ON PEGE.POSEmployeeGroupID = PEG.ID")
             sSQL.AppendLine("WHERE	PSTGM.MachineName = " & typConnection.dbcConnector.Str2SQL(Environment.MachineName.ToString))
-            sSQL.AppendLine("AND PSTGM.Active = " & eActive.Active)
+            sSQL.AppendLine("AND PSTGM.Active = " & YesNoType.Yes)
             sSQL.AppendLine("AND PGS.POSScreenID IN (" & sPOSScreenIDs & ")")
 
             If lEmployeeID = 0 Then
-                sSQL.AppendLine("AND PEG.NotLoggedInGroup = " & eActive.Active)
+                sSQL.AppendLine("AND PEG.NotLoggedInGroup = " & YesNoType.Yes)
             Else
                 sSQL.AppendLine("AND PEGE.EmployeeID = " & lEmployeeID)
             End If

@@ -448,8 +448,7 @@ Public Class clsPickupDeliveryArea
     ''' </summary>
     Function GetDetails(ByRef lID As Long, ByRef sCode As String, ByRef sDescription As String, ByVal sSearch1 As String, ByVal sSearch2 As String, ByVal eSearch As AdvancedTextBox.eSearchField, ByVal chlHandler As CentralHandlerLibrary.Handler) As Boolean Implements AdvancedTextBox.iGetDetails.GetDetails
         Try
-            Dim cggGetDetails As New CommonGetDetails(chlHandler)
-            Return cggGetDetails.GenericGetDetails(lID, sCode, sDescription, sSearch1, sSearch2, eSearch, "[PickupDeliveryArea]", "Code", "Description", "", "", "[PickupDeliveryArea_ML]", "PickupDeliveryAreaID", False)
+            Return clsCommonFunctions.GetDetail(lID, sCode, sDescription, eSearch, "PickupDeliveryArea", "Code", "Description", True, "PickupDeliveryAreaID", chlHandler)
         Catch ex As Exception
             chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, VB.MsgBoxStyle.Exclamation)
             Return False

@@ -352,7 +352,7 @@ Public Class clsPreInvoice_SalesOrder
                 typHdr.ID = typSalesOrder.ProFormaInvoiceID
                 Call clsInvHeader.GetDetails(typHdr.ID, typHdr.InvoiceNo, "", "", "", eSearchField.BooleanField1, typConnection.chlHandler)
 
-                typHdr.StatusID = clsInvoiceStatus.get_InvoiceStatusID(eInvoiceStatus.eDB, typConnection) 'Invoice is now ready to be worked on, updated to Draft Invoice
+                typHdr.StatusID = clsInvoiceStatus.InvoiceStatusID(eInvoiceStatus.eDB, typConnection) 'Invoice is now ready to be worked on, updated to Draft Invoice
                 sSQL = clsInvoiceHeader.GetSQL_Update_FMS_InvoiceHeader(typHdr, typConnection)
 
                 bOK = typConnection.dbcConnector.ExecTransaction(sSQL)
@@ -498,7 +498,7 @@ Public Class clsPreInvoice_SalesOrder
             Call InitialiseVariables(typConnection)
 
             typInvoice.Type_InvCred = _lInvoiceTypeID
-            typInvoice.StatusID = clsInvoiceStatus.get_InvoiceStatusID(eInvoiceStatus.eProFormaInvoice, typConnection)
+            typInvoice.StatusID = clsInvoiceStatus.InvoiceStatusID(eInvoiceStatus.eProFormaInvoice, typConnection)
             ' Same order ID and run type as a full invoice, so the reserved row carries the same
             ' links to the order.
             typInvoice.NumField1 = typSalesOrder.ID

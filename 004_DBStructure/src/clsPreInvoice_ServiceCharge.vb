@@ -92,7 +92,7 @@ Public Class clsPreInvoice_ServiceCharge
             sSql += ", WMS_ServiceCharge.SubTotal AS NumField4 "
             ' The type goes in NumField7 on the line. The detail header stores the same type in
             ' NumField4.
-            sSql += ", " & eFMS_InvoiceType.ServiceCharge & " AS NumField7 "
+            sSql += ", " & clsEnums.enumInvLineTypes.WMS_ServiceChargeInvoice & " AS NumField7 "
             sSql += ", WMS_ServiceCharge.WarehouseID AS NumField8 "
             sSql += ", WMS_ServiceCharge.Generated AS NumField9 "
             sSql += ", WMS_ServiceCharge.ChargeDate AS DateField1 "
@@ -201,7 +201,7 @@ Public Class clsPreInvoice_ServiceCharge
             typInvoice.TextField5 = typServiceCharge.CustomerReference
             typInvoice.NumField1 = typServiceCharge.ID
             typInvoice.NumField3 = typServiceCharge.WarehouseID
-            typInvoice.NumField4 = eFMS_InvoiceType.ServiceCharge
+            typInvoice.NumField4 = clsEnums.enumInvLineTypes.WMS_ServiceChargeInvoice
             typInvoice.NumField10 = lInvoiceRunTypeID
             typInvoice.DateField1 = typServiceCharge.ChargeDate
             typInvoice.DateField2 = typServiceCharge.ChargeDate
@@ -231,7 +231,7 @@ Public Class clsPreInvoice_ServiceCharge
             typLine.NumField2 = 0 'Para nao pre-inv junto com as siteLevel
             typLine.NumField3 = typServiceCharge.Tax
             typLine.NumField4 = typServiceCharge.SubTotal
-            typLine.NumField7 = eFMS_InvoiceType.ServiceCharge
+            typLine.NumField7 = clsEnums.enumInvLineTypes.WMS_ServiceChargeInvoice
             typLine.NumField8 = typServiceCharge.WarehouseID
             typLine.NumField9 = typServiceCharge.Generated
             typLine.DateField1 = typServiceCharge.ChargeDate

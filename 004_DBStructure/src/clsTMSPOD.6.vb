@@ -151,8 +151,8 @@ Partial Public Class clsTMSPOD
                                 Else
                                     ' In TestingMode every depot's email goes to Email.Receiver
                                     ' instead of the depot's own address.
-                                    If TestingMode Then
-                                        clsMailObject.SendMail("Reject pickups for " & strCurrentDepot & " Depot", strMessage, strSenderFromEmailAddress, Email.Receiver, "", "", True)
+                                    If clsTestingMode.TestingMode Then
+                                        clsMailObject.SendMail("Reject pickups for " & strCurrentDepot & " Depot", strMessage, strSenderFromEmailAddress, clsTestingMode.Email.Receiver, "", "", True)
                                     Else
                                         clsMailObject.SendMail("Reject pickups for " & strCurrentDepot & " Depot", strMessage, strSenderFromEmailAddress, strReceiverToEmailAddress, "", "", True)
                                     End If
@@ -212,8 +212,8 @@ Partial Public Class clsTMSPOD
                         If strSenderFromEmailAddress = "" Or strReceiverToEmailAddress = "" Then
                             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, "Could not find a valid email address", MsgBoxStyle.Critical)
                         Else
-                            If TestingMode Then
-                                clsMailObject.SendMail("Reject pickup for " & strCurrentDepot & " Depot", strMessage, strSenderFromEmailAddress, Email.Receiver, "", "", True)
+                            If clsTestingMode.TestingMode Then
+                                clsMailObject.SendMail("Reject pickup for " & strCurrentDepot & " Depot", strMessage, strSenderFromEmailAddress, clsTestingMode.Email.Receiver, "", "", True)
                             Else
                                 clsMailObject.SendMail("Reject picked for " & strCurrentDepot & " Depot", strMessage, strSenderFromEmailAddress, strReceiverToEmailAddress, "", "", True)
                             End If

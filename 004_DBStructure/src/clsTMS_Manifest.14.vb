@@ -900,4 +900,71 @@ Partial Public Class clsTMS_Manifest
 #End Region
 
 
+#Region "In transit"
+
+    ''' <summary>
+    ''' The batch that makes the manifest's container lines that are ready (Ready, Notified, or open
+    ''' to pick up, deliver or return) active, as SetAllReadyAndNotifiedLinesToInTransit does for the
+    ''' other lines.
+    ''' </summary>
+    Public Shared Function SetAllReadyEquivContainerLinesToInTransit(ByVal lManifestID As Long, ByVal typConnection As IConnectionVars) As String
+        Dim lstStatusIDs As New List(Of Long)
+        For Each eStatus As e_TrackingStatus In {e_TrackingStatus.Ready, e_TrackingStatus.Notified, e_TrackingStatus.eOpenToPickup, e_TrackingStatus.eOpenToDeliver, e_TrackingStatus.eOpenToReturn}
+            lstStatusIDs.Add(clsParamVar.GetID(typConnection, "TRACKING_STATUS", CInt(eStatus), ReturnTypes.NumField1, False))
+        Next
+        Return GetSQL_MainManifestContainerLinesToActive(" WHERE MTRK.ManifestID = " & lManifestID & " AND MTRK.LineStatusID IN (" & String.Join(",", lstStatusIDs) & ")" & vbCrLf, typConnection)
+    End Function
+
+    ''' <summary>
+    ''' Once the manifest is in transit, its consignments that are handed to an onforwarder
+    ''' (Forwarding_OnforwarderID set) and still in transit move to With Onforwarder.
+    ''' </summary>
+    Public Shared Function ChangeConsignmentStateOfManifestConsignmentsInTransitToWithOnforwarder(ByVal lManifestID As Long, ByVal bWithinTxn As Boolean, ByVal typConnection As IConnectionVars) As Boolean
+        Try
+            Dim lInTransitID As Long = clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", CInt(eConsignOperStatus.InTransit), ReturnTypes.NumField1, False)
+            Dim dtsConsignments As DataSet = typConnection.dbcConnector.GetDataSet("SELECT DISTINCT CN.ID FROM TMS_Consignment AS CN INNER JOIN TMS_ManifestLine AS ML ON ML.ConsignmentID = CN.ID " &
+                                                                                  " WHERE ML.ManifestID = " & lManifestID & " AND CN.Forwarding_OnforwarderID > 0 AND CN.PhysicalStatusID = " & lInTransitID)
+            Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsConsignments)
+                Case TrueFalseErrorType.Error
+                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                    Return False
+                Case TrueFalseErrorType.False
+                    For Each drwConsignment As DataRow In dtsConsignments.Tables(0).Rows
+                        If Not clsConsignment.UpdateConsigmmentStatus(CLng(drwConsignment("ID")), eConsignOperStatus.WithOnforwarder, typConnection, eConsignFinStatus.NoChange, bWithinTxn) Then Return False
+                    Next
+            End Select
+            Return True
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' The delivered manifest lines of the barcode (an item line's barcode or an unsplit
+    ''' consignment's number), latest first, with the manifest's depots.
+    ''' </summary>
+    Public Shared Function GetDeliveredConsignmentsForBarcode(ByVal sBarcode As String, ByVal typConnection As IConnectionVars) As DataView
+        Dim dtvLines As DataView = GetManifestLinesView(" WHERE " & BarcodeMatch(sBarcode, 0, typConnection) &
+                                                        " AND ManifestLine.LineStatusID = " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", CInt(e_TrackingStatus.Delivered), ReturnTypes.NumField1, False), typConnection)
+        If dtvLines IsNot Nothing Then dtvLines.Sort = "ManifestLineID DESC"
+        Return dtvLines
+    End Function
+#End Region
+
+
+    ''' <summary>
+    ''' The line haul filter for the legs of the manifest: one " OR (...)" group per sub-manifest,
+    ''' built as GetSQL_FilterForLineHaul builds it for the sub-manifest's own from and to depots.
+    ''' </summary>
+    Private Shared Function GetSQL_FilterForLineHaulSubManifest(ByVal lstSubManifest As List(Of cls_TMS_Manifest), ByVal typTrackingParams As clsTrackingParams, ByVal bShowAll As Boolean,
+                                                                ByVal typConnection As IConnectionVars) As String
+        Dim sSql As String = ""
+        For Each typSubManifest As cls_TMS_Manifest In lstSubManifest
+            sSql &= " OR " & GetSQL_FilterForLineHaul(New List(Of cls_TMS_Manifest), typTrackingParams, typSubManifest.FromDepotID, typSubManifest.ToDepotID, bShowAll, typConnection) & vbCrLf
+        Next
+        Return sSql
+    End Function
+
+
 End Class

@@ -327,7 +327,7 @@ Public Class clsTMS_ThirdPartyInvoice
             Dim iTextWriter As iTextSharp.text.pdf.PdfWriter = iTextSharp.text.pdf.PdfWriter.GetInstance(iTextSharpReadDoc, memStrm)
             ' The rewritten copy is written as PDF 1.4 so that PdfSharp can open it when the
             ' original could not be opened.
-            iTextWriter.SetPdfVersion(iTextSharp.text.pdf.PdfWriter.PDF_VERSION_1_4)
+            iTextWriter.PdfVersion = iTextSharp.text.pdf.PdfWriter.VERSION_1_4
 
             ''Open the document for writing
             iTextSharpReadDoc.Open()

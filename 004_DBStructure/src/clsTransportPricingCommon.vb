@@ -509,4 +509,208 @@ Partial Public Class clsTransportPricingCommon
 #End Region
 
 
+#Region "Fuel levy and financial status"
+
+    ''' <summary>
+    ''' The pallet excess weight limit (kg per pallet): the PRICING preference
+    ''' PALLET_EXCESS_WEIGHT_THRESHOLD when set, otherwise dDefault.
+    ''' </summary>
+    Public Shared Function GetPalletExcessWeightThreshold(ByVal dDefault As Double, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars) As Double
+        Try
+            Dim lThreshold As Long = New clsDefaultValueVar(typConnection, "PRICING").GetValue_DefaultValue("PALLET_EXCESS_WEIGHT_THRESHOLD")
+            If lThreshold > 0 Then Return lThreshold
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return dDefault
+    End Function
+
+    ''' <summary>
+    ''' Prices the fuel levy line (the extra charge of the fuel levy pricing code, when the
+    ''' consignment has one): its rate is the levy percentage found on the code's price card, its
+    ''' total that percentage of the freight subtotal and of the extra charges that take the levy,
+    ''' plus the card's fixed amount. The consignment's extra charges, tax and total follow.
+    ''' </summary>
+    Public Shared Sub CalculateFuelLevy(ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars, ByRef typConsignment As LANTAVIA.Entities.cls_TMS_Consignment,
+                                        ByVal typFuelLevyCode As clsNewPricingCodeVariables, ByVal typCalc As cls_TMSPricingCalculationVariables)
+        Try
+            If typFuelLevyCode Is Nothing OrElse typConsignment.ExtraChargeLines Is Nothing Then Return
+            Dim typCharge As cls_ExtraCharge = clsTransportPricing_ExtraCharges_Cache.GetCharge("PricingCodePID = " & typFuelLevyCode.prmPricingCode.ID & " AND Active = 1", typConnection)
+            If typCharge.ID <= 0 Then Return
+            Dim iLevy As Integer = GetExtraChargeRowIndex(typConsignment.ExtraChargeLines, typCharge.ID, typCharge.Code, typConnection)
+            If iLevy < 0 Then Return
+            With typConsignment.ExtraChargeLines(iLevy)
+                If .Override <> YesNoType.Yes Then
+                    Dim typSearch As cls_PricingSearch = typFuelLevyCode.AssignValuesToPricingCode(typConsignment, 0)
+                    typFuelLevyCode.AssignToPricingSearch(typSearch, GetConsignmentPricingDate(typConsignment, typConnection))
+                    typSearch.SearchQuantity = 1
+                    If typFuelLevyCode.SearchPricingValues(typSearch) = TrueFalseErrorType.True Then
+                        Dim decBase As Decimal = typConsignment.SubTotal
+                        For i As Integer = 0 To typConsignment.ExtraChargeLines.Length - 1
+                            If i <> iLevy AndAlso typConsignment.ExtraChargeLines(i)._ApplyFuelLevy = YesNoType.Yes Then decBase += CDec(typConsignment.ExtraChargeLines(i).Total)
+                        Next
+                        .Quantity = 1
+                        .Rate = typSearch.VariableValue
+                        .FixedAmount = typSearch.FixedValue
+                        .Total = gcmlFunction.RoundNumber(decBase * CDec(typSearch.VariableValue) / 100 + CDec(typSearch.FixedValue), 2)
+                        ._PricedOK = YesNoType.Yes
+                        typConsignment.ExtraChargeCalcDescription.AppendLine($"Fuel levy {FormQty(CDec(typSearch.VariableValue))}% of {FormCurrency(decBase)} = {FormCurrency(CDec(.Total))}")
+                    Else
+                        ._PricedOK = YesNoType.No
+                        typConsignment.ExtraChargeCalcDescription.AppendLine("* Fuel levy rate not found")
+                    End If
+                End If
+            End With
+            With typConsignment
+                .ExtraCharges = CDec(.ExtraChargeLines.Sum(Function(x) x.Total))
+                Dim decTaxRate As Decimal = If(.Customer IsNot Nothing AndAlso .Customer.TaxExemptFlag = YesNoType.Yes, 0, clsTax.GetDefaultTaxRate(typConnection))
+                .Tax = gcmlFunction.RoundNumber((.SubTotal + .ExtraCharges) * decTaxRate / 100, -1)
+                .Total = .SubTotal + .ExtraCharges + .Tax
+            End With
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' After pricing, a consignment that is still Entered or Priced becomes Priced when it priced OK
+    ''' and Entered (unpriced) when it did not. Later financial statuses are left as they are.
+    ''' </summary>
+    Public Shared Sub SetConsignmentFinancialStatus(ByRef typConsignment As LANTAVIA.Entities.cls_TMS_Consignment, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars)
+        Try
+            Select Case CType(clsParamVar.GetEnum(typConnection, "CONSIGN_FIN_STATUS", typConsignment.FinancialStatusID, ReturnTypes.NumField1, False), eConsignFinStatus)
+                Case eConsignFinStatus.Entered, eConsignFinStatus.Priced
+                    Dim eNew As eConsignFinStatus = If(typConsignment.PricedOK = YesNoType.Yes, eConsignFinStatus.Priced, eConsignFinStatus.Entered)
+                    Dim lNewID As Long = clsParamVar.GetID(typConnection, "CONSIGN_FIN_STATUS", CInt(eNew), ReturnTypes.NumField1, False)
+                    If lNewID > 0 Then typConsignment.FinancialStatusID = lNewID
+            End Select
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+    End Sub
+#End Region
+
+
+#Region "Charge searches"
+
+    ''' <summary>
+    ''' When a consignment-level search found nothing, searches again with each line's values in
+    ''' turn; the first line that finds a price wins and its search replaces typSearch. True when one
+    ''' did.
+    ''' </summary>
+    Public Shared Function RetrySearchIfConsignmentLineBased(ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars, ByRef typSearch As cls_PricingSearch,
+                                                             ByVal prcCode As clsNewPricingCodeVariables, ByVal typConsignment As LANTAVIA.Entities.cls_TMS_Consignment) As TrueFalseErrorType
+        Try
+            If typConsignment.ConsignmentLines Is Nothing Then Return TrueFalseErrorType.False
+            For iLine As Integer = 0 To typConsignment.ConsignmentLines.Length - 1
+                Dim typLineSearch As cls_PricingSearch = prcCode.AssignValuesToPricingCode(typConsignment, iLine)
+                prcCode.AssignToPricingSearch(typLineSearch)
+                typLineSearch.SearchQuantity = typSearch.SearchQuantity
+                If prcCode.SearchPricingValues(typLineSearch) = TrueFalseErrorType.True Then
+                    typSearch = typLineSearch
+                    prcCode.LastPricingSearch = typLineSearch.Clone
+                    Return TrueFalseErrorType.True
+                End If
+            Next
+            Return TrueFalseErrorType.False
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return TrueFalseErrorType.Error
+    End Function
+
+    ''' <summary>
+    ''' The consignment's extra charge line of the associated pricing code with the given internal
+    ''' code, priced from its card (searched for the chargeable commodity lChargeableCommodityID when
+    ''' given): bFound tells whether a price was found (else the line keeps a rate of 0). With
+    ''' bAddIfMissing the line is added when the consignment has none. A new, unattached line when
+    ''' no such code is associated.
+    ''' </summary>
+    Public Shared Function GetChargeFromExtraChargeItems(ByRef typConsignment As LANTAVIA.Entities.cls_TMS_Consignment, ByVal lstAssocPrcCodes As List(Of clsNewPricingCodeVariables),
+                                                         ByVal eInternalCode As enumInternalPricingCode, ByRef bFound As Boolean, ByVal bAddIfMissing As Boolean,
+                                                         ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars, Optional ByVal lChargeableCommodityID As Long = 0) As cls_TMS_ConsignmentExtraCharges
+        bFound = False
+        Try
+            Dim prcCode As clsNewPricingCodeVariables = If(lstAssocPrcCodes, New List(Of clsNewPricingCodeVariables)).FirstOrDefault(Function(x) x.eInternalPricingEnum = eInternalCode)
+            If prcCode Is Nothing Then Return New cls_TMS_ConsignmentExtraCharges
+            Dim typSearch As cls_PricingSearch = prcCode.AssignValuesToPricingCode(typConsignment, 0)
+            If lChargeableCommodityID > 0 Then prcCode.SetPricingTableID(enumPricingTableType.COMMODITY_CODE, lChargeableCommodityID)
+            prcCode.AssignToPricingSearch(typSearch)
+            typSearch.SearchQuantity = 1
+            bFound = prcCode.SearchPricingValues(typSearch) = TrueFalseErrorType.True
+            Dim iLine As Integer = -1
+            If bAddIfMissing Then
+                EnsureExtraChargeAdded(typConnection, typConsignment, prcCode, typSearch, 1, iLine, True)
+            Else
+                Dim typCharge As cls_ExtraCharge = clsTransportPricing_ExtraCharges_Cache.GetCharge("PricingCodePID = " & prcCode.prmPricingCode.ID & " AND Active = 1", typConnection)
+                iLine = GetExtraChargeRowIndex(typConsignment.ExtraChargeLines, typCharge.ID, typCharge.Code, typConnection)
+            End If
+            If iLine < 0 Then Return New cls_TMS_ConsignmentExtraCharges
+            With typConsignment.ExtraChargeLines(iLine)
+                If bFound AndAlso .Override <> YesNoType.Yes Then
+                    .Rate = typSearch.VariableValue
+                    .FixedAmount = typSearch.FixedValue
+                End If
+            End With
+            Return typConsignment.ExtraChargeLines(iLine)
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return New cls_TMS_ConsignmentExtraCharges
+    End Function
+#End Region
+
+
+#Region "Excess weight and oversize"
+
+    ''' <summary>
+    ''' Sets the excess dimensions charge's search quantity to the number of items and pallets on
+    ''' lines over the maximum dimensions (at least 1), and describes them in sScalesWeightEval.
+    ''' </summary>
+    Public Shared Sub PopulateOversizeChargePricingCriteria(ByVal prcCode As clsNewPricingCodeVariables, ByRef typSearch As cls_PricingSearch, ByVal typConsignment As LANTAVIA.Entities.cls_TMS_Consignment,
+                                                            ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars, ByRef sScalesWeightEval As String)
+        Try
+            Dim lstOversize As List(Of cls_TMS_ConsignmentLine) = typConsignment.ConsignmentLines.Where(Function(x) x._DimensionsExceeded = YesNoType.Yes).ToList
+            Dim decUnits As Decimal = lstOversize.Sum(Function(x) CDec(x.Metrics.Items + x.Metrics.Pallets))
+            typSearch.SearchQuantity = Math.Max(decUnits, 1D)
+            If lstOversize.Count > 0 Then sScalesWeightEval = $"{lstOversize.Count} line(s), {FormQty(decUnits)} unit(s) over the maximum dimensions"
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The excess weight charge of each line: the line's chargeable weight (the greater of dead
+    ''' weight and converted cubic weight) over its limit (the pallet excess weight limit times its
+    ''' items and pallets) is priced on the excess weight multiplier code's card. One entry per line
+    ''' over its limit: Weight is the excess, Rate the line's charge.
+    ''' </summary>
+    Public Shared Function CalculateExtraChargeUsingExcessWeightMultiplier(ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars, ByVal typConsignment As LANTAVIA.Entities.cls_TMS_Consignment,
+                                                                           ByVal typCommodityVar As clsCommodityVariables, ByVal typCalc As cls_TMSPricingCalculationVariables,
+                                                                           ByVal lstAssocPrcCodes As List(Of clsNewPricingCodeVariables), ByVal sCubicUOM As String) As List(Of cls_ConsignmentLineRate)
+        Dim lstRates As New List(Of cls_ConsignmentLineRate)
+        Try
+            Dim prcCode As clsNewPricingCodeVariables = If(lstAssocPrcCodes, New List(Of clsNewPricingCodeVariables)).FirstOrDefault(Function(x) x.eInternalPricingEnum = enumInternalPricingCode.ExcessWeightMultiplier)
+            If prcCode Is Nothing OrElse typCalc.dPalletExcessWeightThreshold <= 0 Then Return lstRates
+            For iLine As Integer = 0 To typConsignment.ConsignmentLines.Length - 1
+                Dim typLine As cls_TMS_ConsignmentLine = typConsignment.ConsignmentLines(iLine)
+                Dim decWeight As Decimal = Math.Max(CDec(typLine.Metrics.Weight), typLine._decCubicConversion * CDec(typLine.Metrics.Cubic))
+                Dim decLimit As Decimal = typCalc.dPalletExcessWeightThreshold * CDec(typLine.Metrics.Items + typLine.Metrics.Pallets)
+                If decWeight <= decLimit Then Continue For
+                Dim typSearch As cls_PricingSearch = prcCode.AssignValuesToPricingCode(typConsignment, iLine)
+                prcCode.AssignToPricingSearch(typSearch)
+                typSearch.SearchQuantity = decWeight - decLimit
+                If prcCode.SearchPricingValues(typSearch) <> TrueFalseErrorType.True Then Continue For
+                Dim decCharge As Decimal = (decWeight - decLimit) * CDec(typSearch.VariableValue) + CDec(typSearch.FixedValue)
+                lstRates.Add(New cls_ConsignmentLineRate With {.ConsignmentLineID = typLine.ID, .LineNumber = typLine.LineNumber, .Weight = decWeight - decLimit, .WeightLimit = decLimit, .Rate = decCharge})
+                typLine.CalcDescription.AppendLine($"Excess weight {FormQty(decWeight - decLimit)} {sCubicUOM} over {FormQty(decLimit)} {sCubicUOM} = {FormCurrency(decCharge)}")
+            Next
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return lstRates
+    End Function
+#End Region
+
+
 End Class

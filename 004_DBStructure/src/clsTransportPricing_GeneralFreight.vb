@@ -578,4 +578,156 @@ Partial Public Class clsTransportPricing_GeneralFreight
 	End Function
 
 
+	''' <summary>
+	''' When the pricing code found its price through the reciprocal charge zone (the return
+	''' direction), says so in the line's calculation notes.
+	''' </summary>
+	Private Sub SetConsignmentReciprocalMessages(ByVal typSearch As cls_PricingSearch, ByVal typLine As cls_TMS_ConsignmentLine, ByVal typPricingCode As clsNewPricingCodeVariables, ByVal bConsignmentLevel As Boolean)
+		Try
+			If typPricingCode Is Nothing OrElse Not typPricingCode.UsingReciprocalDeliveryZones Then Return
+			Dim sMessage As String = $"Priced using the reciprocal charge zone {typPricingCode.ReciprocalChargeZoneCode} {typPricingCode.ReciprocalChargeZoneDesc}".TrimEnd
+			If typLine IsNot Nothing Then typLine.CalcDescription.AppendLine(sMessage)
+		Catch ex As Exception
+			_typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+		End Try
+	End Sub
+
+
+	''' <summary>
+	''' The revenue lines of the priced consignment: one per pricing code for the lines it priced,
+	''' and one for the extra charges, each at the pickup depot on the pricing date.
+	''' </summary>
+	Private Function GetConsignmentRevenueList(ByVal typConsignment As cls_TMS_Consignment, ByVal dicLinesByPrcCode As Dictionary(Of Long, List(Of cls_TMS_ConsignmentLine))) As List(Of cls_TMS_ConsignmentRevenue)
+		Dim lstRevenue As New List(Of cls_TMS_ConsignmentRevenue)
+		Try
+			Dim dtmDate As Date = clsTransportPricingCommon.GetConsignmentPricingDate(typConsignment, _typConnection)
+			Dim AddLine = Sub(dblAmount As Double)
+							  If dblAmount <> 0 Then lstRevenue.Add(New cls_TMS_ConsignmentRevenue With {.ConsignmentID = typConsignment.ID, .DepotID = typConsignment.PickupDepotID,
+																										 .Amount = dblAmount, .RevenueDate = dtmDate})
+						  End Sub
+			If dicLinesByPrcCode IsNot Nothing AndAlso dicLinesByPrcCode.Count > 0 Then
+				For Each lstLines As List(Of cls_TMS_ConsignmentLine) In dicLinesByPrcCode.Values
+					AddLine(lstLines.Sum(Function(x) x.LineTotal))
+				Next
+			Else
+				AddLine(CDbl(typConsignment.SubTotal))
+			End If
+			AddLine(CDbl(typConsignment.ExtraCharges))
+		Catch ex As Exception
+			_typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+		End Try
+		Return lstRevenue
+	End Function
+
+
+	''' <summary>
+	''' Whether the consignment (iLine -1) or one line is charged by cubic weight (the cubic at the
+	''' line's conversion rate exceeds the dead weight) or by dead weight.
+	''' </summary>
+	Private Function GetOverallWeightType(ByVal typConsignment As cls_TMS_Consignment, ByVal typPricingCode As clsNewPricingCodeVariables, ByVal iLine As Integer) As enumOverallWeightCalulationType
+		Dim decCubicWeight As Decimal = 0
+		Dim decDeadWeight As Decimal = 0
+		Try
+			For i As Integer = 0 To typConsignment.ConsignmentLines.Length - 1
+				If iLine >= 0 AndAlso i <> iLine Then Continue For
+				With typConsignment.ConsignmentLines(i)
+					decCubicWeight += GetCubicConversionUnit(typConsignment, i, typPricingCode) * CDec(.Metrics.Cubic)
+					decDeadWeight += CDec(.Metrics.Weight)
+				End With
+			Next
+		Catch ex As Exception
+			_typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+		End Try
+		Return If(decCubicWeight > decDeadWeight, enumOverallWeightCalulationType.ByCubicWeight, enumOverallWeightCalulationType.ByDeadWeight)
+	End Function
+
+	''' <summary>
+	''' The quantity a commodity line is charged for: its item count when positive, otherwise its
+	''' pallet count (as the line's description states it).
+	''' </summary>
+	Private Function GetCommodityChargeQty(ByVal typConsignment As cls_TMS_Consignment, ByVal iLine As Integer, ByVal typCommodity As cls_ConsignmentLineCommodityChargeDetail,
+										   ByVal typPricingCode As clsNewPricingCodeVariables) As Decimal
+		With typConsignment.ConsignmentLines(iLine)
+			Return If(.Metrics.Items > 0, CDec(.Metrics.Items), CDec(.Metrics.Pallets))
+		End With
+	End Function
+
+	''' <summary>
+	''' Searches the pricing code's price card for the charge quantity; Succeeded when a price was
+	''' found (typSearch then holds its rate, fixed amount, minimum and breaks), Error otherwise.
+	''' </summary>
+	Private Function GetPricingBreakQty(ByVal eOverallMethod As enumConOverallPricingMethod, ByVal typConsignment As cls_TMS_Consignment, ByVal iLine As Integer,
+										ByVal typPricingCode As clsNewPricingCodeVariables, ByRef typSearch As cls_PricingSearch, ByVal decChargeQty As Decimal,
+										ByVal typMainPricingCode As clsNewPricingCodeVariables) As TrueFalseErrorType
+		Try
+			typSearch.SearchQuantity = decChargeQty
+			If typPricingCode.SearchPricingValues(typSearch) = TrueFalseErrorType.True Then Return TrueFalseErrorType.Succeeded
+		Catch ex As Exception
+			_typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+		End Try
+		Return TrueFalseErrorType.Error
+	End Function
+
+	''' <summary>
+	''' The price of decChargeQty units of the commodity from the search result: quantity times the
+	''' rate (per break, cumulatively, when the card has quantity breaks) plus the fixed amount, at
+	''' least the minimum; bUseMinQty tells that the minimum was charged. The working goes to the
+	''' line's calculation notes.
+	''' </summary>
+	Private Function GetCommodityPrice(ByVal typConsignment As cls_TMS_Consignment, ByVal iLine As Integer, ByVal typPricingCode As clsNewPricingCodeVariables,
+									   ByVal typSearch As cls_PricingSearch, ByVal decChargeQty As Decimal, ByRef sErrorMessage As String, ByVal sCommodityCode As String,
+									   ByRef bUseMinQty As Boolean, ByVal typMainPricingCode As clsNewPricingCodeVariables, ByVal bAddOnPricingCode As Boolean) As Decimal
+		Dim decPrice As Decimal = 0
+		Try
+			Dim sInfo As String = ""
+			If typSearch.QtyBreaks IsNot Nothing AndAlso typSearch.QtyBreaks.Length > 1 Then
+				decPrice = GetCumulativePrice(typSearch.QtyBreaks, 0, decChargeQty, sInfo)
+			Else
+				decPrice = decChargeQty * CDec(typSearch.VariableValue) + CDec(typSearch.FixedValue)
+				sInfo = $"{FormQty(decChargeQty)} x {FormCurrency(CDec(typSearch.VariableValue))}" & If(typSearch.FixedValue <> 0, $" + {FormCurrency(CDec(typSearch.FixedValue))}", "")
+			End If
+			bUseMinQty = decPrice < CDec(typSearch.MinimumValue)
+			If bUseMinQty Then
+				decPrice = CDec(typSearch.MinimumValue)
+				sInfo &= $" (minimum {FormCurrency(decPrice)})"
+			End If
+			typConsignment.ConsignmentLines(iLine).CalcDescription.AppendLine($"{If(bAddOnPricingCode, typPricingCode.DescribePricingCode & ": ", "")}{sCommodityCode} {sInfo} = {FormCurrency(decPrice)}")
+		Catch ex As Exception
+			sErrorMessage = ex.Message
+			_typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+		End Try
+		Return decPrice
+	End Function
+
+
+	''' <summary>
+	''' Prices the pallets of the lines that the product charges left unpriced (no commodity charge
+	''' detail, or one with no total) on the pricing code's card by their pallet count; each such
+	''' line's total goes to the pallet charges.
+	''' </summary>
+	Private Sub CalculatePalletCharges(ByRef typLineChargeDetail As cls_TMSPricingLineChargeDetail, ByRef typConsignment As cls_TMS_Consignment, ByRef sErrorMessage As String,
+									   ByVal typPricingCode As clsNewPricingCodeVariables)
+		Try
+			For i As Integer = 0 To typConsignment.ConsignmentLines.Length - 1
+				Dim typLine As cls_TMS_ConsignmentLine = typConsignment.ConsignmentLines(i)
+				If typLine.Metrics.Pallets <= 0 Then Continue For
+				If typLineChargeDetail._CommodityDetail.ContainsKey(i) AndAlso typLineChargeDetail._CommodityDetail(i).LineTotal <> 0 Then Continue For
+				Dim typSearch As cls_PricingSearch = typPricingCode.AssignValuesToPricingCode(typConsignment, i)
+				typPricingCode.AssignToPricingSearch(typSearch)
+				If GetPricingBreakQty(_eOverallMethod, typConsignment, i, typPricingCode, typSearch, CDec(typLine.Metrics.Pallets), typPricingCode) <> TrueFalseErrorType.Succeeded Then Continue For
+				Dim bUseMinQty As Boolean
+				Dim decTotal As Decimal = GetCommodityPrice(typConsignment, i, typPricingCode, typSearch, CDec(typLine.Metrics.Pallets), sErrorMessage, "Pallets", bUseMinQty, typPricingCode, False)
+				typLineChargeDetail._CommodityDetail(i) = New cls_ConsignmentLineCommodityChargeDetail With {.ChargeQty = CDec(typLine.Metrics.Pallets), .ChargeRate = CDec(typSearch.VariableValue),
+																											  .ChargeFixedAmt = CDec(typSearch.FixedValue), .MinChargeAmt = CDec(typSearch.MinimumValue),
+																											  .LineTotal = decTotal, .ChargedAsPallet = True}
+				typLine.LineTotal = decTotal
+				typLine.PricedOK = YesNoType.Yes
+				_typCalc.TotalPalletCharges += decTotal
+			Next
+		Catch ex As Exception
+			_typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+		End Try
+	End Sub
+
+
 End Class 

@@ -535,7 +535,7 @@ Partial Public Class frmPromotionPrice
 
 #End Region
 
-    Private Sub rdoSupplyAltAmount_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub rdoSupplyAltAmount_CheckedChanged(sender As Object, e As EventArgs) Handles rdoSupplyAltAmount.CheckedChanged
         Try
             ' Only acts when this option becomes checked. Unchecking it leaves the labels as
             ' they are.

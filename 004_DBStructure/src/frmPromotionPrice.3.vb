@@ -28,7 +28,7 @@ Partial Public Class frmPromotionPrice
     ''' unchecked and the checked button, so unchecking here changes nothing and the labels switch
     ''' once.
     ''' </summary>
-    Private Sub rdoSupplyAltPercentage_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub rdoSupplyAltPercentage_CheckedChanged(sender As Object, e As EventArgs) Handles rdoSupplyAltPercentage.CheckedChanged
         Try
             If rdoSupplyAltPercentage.Checked Then
                 lblSupplyAltAmount.Visible = False
@@ -42,7 +42,7 @@ Partial Public Class frmPromotionPrice
     End Sub
 
 
-    Private Sub rdoPricePerUOM_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub rdoPricePerUOM_CheckedChanged(sender As Object, e As EventArgs) Handles rdoPricePerUOM.CheckedChanged
         Try
             If rdoPricePerUOM.Checked Then
 
@@ -58,7 +58,7 @@ Partial Public Class frmPromotionPrice
     End Sub
 
 
-    Private Sub rdoDiscountPerUOM_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub rdoDiscountPerUOM_CheckedChanged(sender As Object, e As EventArgs) Handles rdoDiscountPerUOM.CheckedChanged
         Try
             If rdoDiscountPerUOM.Checked Then
 
@@ -72,7 +72,7 @@ Partial Public Class frmPromotionPrice
         End Try
     End Sub
 
-    Private Sub rdoAnyProducts_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub rdoAnyProducts_CheckedChanged(sender As Object, e As EventArgs) Handles rdoAnyProducts.CheckedChanged
         Try
             ' Both branches matter here, unlike the other handlers. "Any products" shows
             ' Multiplier and hides Quantity, and "All products" does the reverse, so the grid
@@ -102,7 +102,7 @@ Partial Public Class frmPromotionPrice
         End Try
     End Sub
 
-    Private Sub rdoAmount_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub rdoAmount_CheckedChanged(sender As Object, e As EventArgs) Handles rdoAmount.CheckedChanged
         Try
             If rdoAmount.Checked Then
                 lblDollar.Visible = True
@@ -113,7 +113,7 @@ Partial Public Class frmPromotionPrice
         End Try
     End Sub
 
-    Private Sub rdoPercentage_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub rdoPercentage_CheckedChanged(sender As Object, e As EventArgs) Handles rdoPercentage.CheckedChanged
         Try
             If rdoPercentage.Checked Then
                 lblDollar.Visible = False

@@ -10,6 +10,6 @@ namespace LANTAVIA.Entities
         public long BankAccountID { get; set; }
         public string DepositNo { get; set; } = "";
         public long UserID { get; set; }
-        public long _CashReceiptIDs { get; set; }
+        public long[] _CashReceiptIDs { get; set; } = new long[0];
     }
 }

@@ -33,6 +33,6 @@ namespace LANTAVIA.Entities
         public eThaiTaxStatus Status { get; set; }
         public long ReplDetailID { get; set; }
         public string Notes { get; set; } = "";
-        public DateTime _OrigUpdated { get; set; }
+        public bool _OrigUpdated { get; set; }
     }
 }

@@ -100,14 +100,10 @@ Public Class LANTAVIA_DX_TreeListNode
     End Sub
 
     ''' <summary>Opens the node (unless its tree list's CanExpand is off); with bExpandChildren its whole branch.</summary>
-    Public Sub Expand(ByVal bExpandChildren As Boolean)
+    Public Overrides Sub Expand(ByVal bExpandChildren As Boolean)
         Dim tlOwner As LANTAVIA_DX_TreeList = TryCast(Me.TreeList, LANTAVIA_DX_TreeList)
         If tlOwner IsNot Nothing AndAlso Not tlOwner.CanExpand Then Exit Sub
-        If bExpandChildren Then
-            Me.ExpandAll()
-        Else
-            Me.Expanded = True
-        End If
+        MyBase.Expand(bExpandChildren)
     End Sub
 
     ''' <summary>Closes the node; with bCollapseChildren its whole branch.</summary>

@@ -2,11 +2,12 @@
 ' This module holds every rewrite from the project's T-SQL / Access SQL to SQLite, each small and
 ' named here, and nothing else: masking of literals (N'..', [dbo]., Access #dates#, date literal
 ' forms), splitting of batches without semicolons, and the rewrites of one statement (TOP, ISNULL,
-' @@IDENTITY/SCOPE_IDENTITY, @@ROWCOUNT, DATEADD/DATEDIFF/DATEPART parts, LEFT/RIGHT, CONVERT/CAST,
-' + beside text, NOLOCK hints, DELETE without FROM, UPDATE/DELETE .. FROM .. JOIN, (SELECT) UNION
-' (SELECT), CREATE TABLE identity keys, (MAX) and case-insensitive text; bit and datetime stay, as
-' Mono.Data.Sqlite reads them as Boolean and DateTime). The functions SQLite lacks
-' (GETDATE, Now, DATEADD, LEN, LIKE with [..] classes, ...) are in StandInFunctions.
+' @@IDENTITY/SCOPE_IDENTITY, @@ROWCOUNT, DATEADD/DATEDIFF/DATEPART parts, LEFT/RIGHT, CONVERT/CAST
+' (to dates, DECIMAL(p, s) to text), + beside text, NOLOCK hints, DELETE without FROM, UPDATE/DELETE
+' .. FROM .. JOIN, (SELECT) UNION (SELECT), CREATE TABLE identity keys, (MAX) and case-insensitive
+' text; bit and datetime stay, as Mono.Data.Sqlite reads them as Boolean and DateTime). The
+' functions SQLite lacks (GETDATE, Now, DATEADD, LEN, LIKE with [..] classes, ...) are in StandInFunctions;
+' the scalar functions a schema script creates are put in place of their calls here.
 Imports System.Globalization
 Imports System.Text
 Imports System.Text.RegularExpressions
@@ -250,6 +251,82 @@ Friend Module SqlRewrites
 
 #End Region
 
+#Region "Scalar functions of the schema"
+
+    ''' <summary>A scalar function that a schema script creates: its parameters and the expression it returns.</summary>
+    Friend Class ScalarFunction
+        Public ReadOnly Parameters As New List(Of String)
+        Public Body As String
+    End Class
+
+    ''' <summary>
+    ''' CREATE FUNCTION name (@a type, ..) RETURNS type AS BEGIN RETURN expression END (a masked
+    ''' batch): its name, and the function with its expression as written; Nothing for any other form.
+    ''' </summary>
+    Friend Function ParseCreateFunction(ByVal mskSQL As MaskedSql, ByRef sName As String) As ScalarFunction
+        Dim mtcCreate As Match = Regex.Match(mskSQL.Text, "^\s*CREATE\s+FUNCTION\s+(?:dbo\s*\.\s*)?(\x02\d+\x02|\w+)\s*\((.*?)\)\s*RETURNS\s+\w+\s*(?:\([^)]*\))?\s*(?:WITH\s+\w+\s*)?AS\s+BEGIN\s+RETURN\s*(.*?)\s*;?\s*END\s*;?\s*$", RX_OPT Or RegexOptions.Singleline)
+        If Not mtcCreate.Success Then Return Nothing
+        sName = Unmask(mtcCreate.Groups(1).Value, mskSQL).Trim("["c, "]"c, """"c)
+        Dim fncReturn As New ScalarFunction With {.Body = Unmask(mtcCreate.Groups(3).Value, mskSQL)}
+        For Each mtcParameter As Match In Regex.Matches(mtcCreate.Groups(2).Value, "@\w+")
+            fncReturn.Parameters.Add(mtcParameter.Value)
+        Next
+        Return fncReturn
+    End Function
+
+    ''' <summary>
+    ''' Puts each call of a schema's scalar function in a masked statement in place of its
+    ''' expression, its parameters standing for the call's arguments: SQLite has no such functions.
+    ''' </summary>
+    Friend Function InlineFunctions(ByVal sText As String, ByVal mskSQL As MaskedSql, ByVal dicFunctions As Dictionary(Of String, ScalarFunction)) As String
+        If dicFunctions Is Nothing OrElse dicFunctions.Count = 0 Then Return sText
+        Dim rgxCall As New Regex("(?<![\w@#$.])(?:dbo\s*\.\s*)?(\x02\d+\x02|[A-Za-z_]\w*)\s*\(", RX_OPT)
+        For iPass As Integer = 1 To 100
+            ' The last call first, so calls in its arguments are put in place before it.
+            Dim mtcCall As Match = Nothing
+            Dim fncCalled As ScalarFunction = Nothing
+            For Each mtcTry As Match In rgxCall.Matches(sText)
+                Dim fncTry As ScalarFunction = Nothing
+                If dicFunctions.TryGetValue(Unmask(mtcTry.Groups(1).Value, mskSQL).Trim("["c, "]"c, """"c), fncTry) Then mtcCall = mtcTry : fncCalled = fncTry
+            Next
+            If mtcCall Is Nothing Then Exit For
+            Dim lstArgs As New List(Of String)
+            Dim iDepth As Integer = 0
+            Dim iArgStart As Integer = mtcCall.Index + mtcCall.Length
+            Dim iClose As Integer = -1
+            For i As Integer = iArgStart To sText.Length - 1
+                If sText(i) = "("c Then
+                    iDepth += 1
+                ElseIf sText(i) = ")"c Then
+                    If iDepth = 0 Then iClose = i : Exit For
+                    iDepth -= 1
+                ElseIf sText(i) = ","c AndAlso iDepth = 0 Then
+                    lstArgs.Add(sText.Substring(iArgStart, i - iArgStart)) : iArgStart = i + 1
+                End If
+            Next
+            If iClose < 0 Then Exit For
+            lstArgs.Add(sText.Substring(iArgStart, iClose - iArgStart))
+            ' The expression's own literals and names join the statement's marks.
+            Dim mskBody As MaskedSql = Mask(fncCalled.Body)
+            Dim sBody As String = Regex.Replace(mskBody.Text, "([\x01\x02])(\d+)[\x01\x02]",
+                                                Function(m)
+                                                    Dim sbMark As New StringBuilder
+                                                    AppendMark(mskSQL, sbMark, m.Groups(1).Value(0), mskBody.Literals(CInt(m.Groups(2).Value)))
+                                                    Return sbMark.ToString()
+                                                End Function)
+            sBody = Regex.Replace(sBody, "@\w+",
+                                 Function(m)
+                                     Dim iParameter As Integer = fncCalled.Parameters.FindIndex(Function(sParameter) sParameter.Equals(m.Value, StringComparison.OrdinalIgnoreCase))
+                                     If iParameter < 0 Then Return m.Value
+                                     Return "(" & If(iParameter < lstArgs.Count, lstArgs(iParameter), "NULL") & ")"
+                                 End Function)
+            sText = sText.Substring(0, mtcCall.Index) & "(" & sBody & ")" & sText.Substring(iClose + 1)
+        Next
+        Return sText
+    End Function
+
+#End Region
+
 #Region "Rewrites of one statement"
 
     ''' <summary>Rewrites one masked statement from T-SQL / Access SQL to SQLite.</summary>
@@ -304,6 +381,12 @@ Friend Module SqlRewrites
                 Return "T_DATE(" & mtcAs.Groups(1).Value & ")"
             Case "DATETIME", "SMALLDATETIME", "DATETIME2"
                 Return "T_DATETIME(" & mtcAs.Groups(1).Value & ")"
+            Case "VARCHAR", "NVARCHAR", "CHAR", "NCHAR"
+                ' Text of CAST(v AS DECIMAL(p, s)): SQL Server writes s decimals (25 -> '25.00'), SQLite's number text none.
+                Dim mtcDecimal As Match = Regex.Match(mtcAs.Groups(1).Value, "^\s*CAST\s*\((.*)\bAS\s+(DECIMAL|NUMERIC)\s*\(\s*\d+\s*,\s*(\d+)\s*\)\s*\)\s*$", RX_OPT Or RegexOptions.Singleline)
+                If Not mtcDecimal.Success Then Return Nothing
+                Dim sValue As String = mtcDecimal.Groups(1).Value
+                Return "CASE WHEN (" & sValue & ") IS NULL THEN NULL ELSE printf('%." & mtcDecimal.Groups(3).Value & "f', " & sValue & ") END"
             Case Else
                 Return Nothing
         End Select

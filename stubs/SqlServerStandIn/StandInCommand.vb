@@ -1,7 +1,8 @@
 ' Stand-in for SQL Server and the MS Access engine on SQLite (Mono.Data.Sqlite): not a database server.
 ' A command runs a T-SQL batch: it splits it into statements (SqlRewrites), keeps DECLAREd
 ' variables, follows IF [NOT] EXISTS .. ELSE and BEGIN .. END, and hands each statement, rewritten,
-' to SQLite. Result sets come back as DataTables through a DataTableReader.
+' to SQLite. Result sets come back as DataTables through a DataTableReader. A CREATE FUNCTION batch
+' keeps its scalar function in the database, to be put in place of its calls.
 Imports System.Text.RegularExpressions
 
 Public Class StandInCommand
@@ -114,6 +115,12 @@ Public Class StandInCommand
             If CommandType = CommandType.StoredProcedure Then sText = "EXEC " & sText
             Dim typState As New BatchState
             typState.Masked = SqlRewrites.Mask(sText)
+            Dim sFunction As String = ""
+            Dim fncCreated As SqlRewrites.ScalarFunction = SqlRewrites.ParseCreateFunction(typState.Masked, sFunction)
+            If fncCreated IsNot Nothing Then
+                CreateFunction(sFunction, fncCreated)
+                Return typState.Result
+            End If
             typState.Units = SqlRewrites.SplitStatements(typState.Masked.Text)
             typState.IsSingle = typState.Units.Count = 1
             Do While typState.Position < typState.Units.Count
@@ -177,6 +184,20 @@ Public Class StandInCommand
         End Select
     End Sub
 
+    ''' <summary>Keeps a scalar function of the schema in the database (StandIn_Function) and in the connection.</summary>
+    Private Sub CreateFunction(ByVal sName As String, ByVal fncCreated As SqlRewrites.ScalarFunction)
+        Using cmdSqlite As New SqliteCommand("CREATE TABLE IF NOT EXISTS [StandIn_Function] ([Name] TEXT PRIMARY KEY COLLATE NOCASE, [Parameters] TEXT, [Body] TEXT); " &
+                                             "INSERT OR REPLACE INTO [StandIn_Function] ([Name], [Parameters], [Body]) VALUES (@Name, @Parameters, @Body)", _conConnection.InnerConnection)
+            Dim trnCurrent As StandInTransaction = If(_trnTransaction, _conConnection.CurrentTransaction)
+            If trnCurrent IsNot Nothing AndAlso trnCurrent.InnerTransaction IsNot Nothing Then cmdSqlite.Transaction = trnCurrent.InnerTransaction
+            cmdSqlite.Parameters.Add(New SqliteParameter("@Name", sName))
+            cmdSqlite.Parameters.Add(New SqliteParameter("@Parameters", String.Join(",", fncCreated.Parameters)))
+            cmdSqlite.Parameters.Add(New SqliteParameter("@Body", fncCreated.Body))
+            cmdSqlite.ExecuteNonQuery()
+        End Using
+        _conConnection.Functions(sName) = fncCreated
+    End Sub
+
     Private Function Evaluate(ByVal typState As BatchState, ByVal sExpression As String) As Object
         Dim dtValue As DataTable = RunStatement(typState, "SELECT " & sExpression, False)
         If dtValue Is Nothing OrElse dtValue.Rows.Count = 0 Then Return DBNull.Value
@@ -185,6 +206,7 @@ Public Class StandInCommand
 
     ''' <summary>Rewrites and runs one masked statement; its rows are added to the result when bKeep.</summary>
     Private Function RunStatement(ByVal typState As BatchState, ByVal sUnit As String, Optional ByVal bKeep As Boolean = True) As DataTable
+        sUnit = SqlRewrites.InlineFunctions(sUnit, typState.Masked, _conConnection.Functions)
         Dim sSQL As String = SqlRewrites.Unmask(SqlRewrites.RewriteStatement(sUnit), typState.Masked)
         Dim dtResult As DataTable = Nothing
 

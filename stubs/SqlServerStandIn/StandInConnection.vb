@@ -36,6 +36,9 @@ Public Class StandInConnection
 
     Friend Property CurrentTransaction As StandInTransaction
 
+    ''' <summary>The scalar functions the database's schema script created (table StandIn_Function), by name.</summary>
+    Friend ReadOnly Property Functions As New Dictionary(Of String, SqlRewrites.ScalarFunction)(StringComparer.OrdinalIgnoreCase)
+
     Public Overrides Property ConnectionString As String
         Get
             Return _sConnectionString
@@ -109,11 +112,29 @@ Public Class StandInConnection
             _conInner = New SqliteConnection("Data Source=" & sFile & ";Version=3;Journal Mode=WAL;")
             _conInner.Open()
             _eState = ConnectionState.Open
+            LoadFunctions()
         Catch ex As DbException
             Throw
         Catch ex As Exception
             Throw New StandInException("Cannot open the stand-in database: " & ex.Message, ex)
         End Try
+    End Sub
+
+    Private Sub LoadFunctions()
+        Functions.Clear()
+        Using cmdRead As New SqliteCommand("SELECT [Name], [Parameters], [Body] FROM [StandIn_Function] WHERE EXISTS (SELECT 1 FROM sqlite_master WHERE [name] = 'StandIn_Function')", _conInner)
+            Try
+                Using rdrFunctions As SqliteDataReader = cmdRead.ExecuteReader()
+                    Do While rdrFunctions.Read()
+                        Dim fncRead As New SqlRewrites.ScalarFunction With {.Body = rdrFunctions.GetString(2)}
+                        fncRead.Parameters.AddRange(rdrFunctions.GetString(1).Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries))
+                        Functions(rdrFunctions.GetString(0)) = fncRead
+                    Loop
+                End Using
+            Catch ex As SqliteException
+                ' A database without functions has no StandIn_Function table.
+            End Try
+        End Using
     End Sub
 
     Public Overrides Sub Close()

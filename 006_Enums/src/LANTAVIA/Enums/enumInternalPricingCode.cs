@@ -215,5 +215,5 @@ public enum enumInternalPricingCode
     AdditionalLabour = 4582, Storage = 4583, Handling = 4584, OnforwardingCharge = 4585,
     OnforwardingInfo = 4586, OnforwardingByQty = 4587, NoCharge = 4588,
     HomeDeliveryPercentage = 4589, Recharge = 4590, TubsCvrs_RM = 4591,
-    PRCADDONPRICINGCODE = 4592, SsfLocalMileage = 4593
+    PRCADDONPRICINGCODE = 4592, SsfLocalMileage = 4593, APPLY_WEIGHT_PRICING = 4594
 }

@@ -1,0 +1,35 @@
+Imports LANTAVIA.Interfaces
+Imports LANTAVIA.Entities
+Imports System.Reflection
+
+''' <summary>
+''' A debtor's texts in the current language ([Debtor_ML]: DebtorID, LanguageID and the texts that
+''' clsDebtor.GetSQL_Debtor reads through it), as clsCreditor_ML does for creditors.
+''' </summary>
+Public Class clsDebtor_ML
+
+    Private Shared ReadOnly _sColumns() As String = {"DebtorNo", "DebtorName", "PostalContactPerson", "OperationalContactPerson", "Notes", "TaxExempt", "UserDef1", "UserDef2", "UserDef3", "UserDef4", "CompBranch"}
+
+    ''' <summary>
+    ''' Updates the debtor's row of the current language, or inserts it, in the open transaction.
+    ''' </summary>
+    Public Shared Function Update_Debtor_ML(ByVal typDebtor As cls_Debtor, ByVal typConnection As IConnectionVars) As Boolean
+        Try
+            Dim lstValues As New List(Of String)
+            For Each sColumn As String In _sColumns
+                lstValues.Add(typConnection.dbcConnector.Str2SQL(CStr(GetType(cls_Debtor).GetProperty(sColumn).GetValue(typDebtor))))
+            Next
+            Dim sWhere As String = " WHERE [DebtorID] = " & typDebtor.ID & " AND [LanguageID] = " & typConnection.chlHandler.Language.CurrentLanguageID
+            Dim sSQL As String = " IF EXISTS (SELECT [ID] FROM [Debtor_ML]" & sWhere & ")" & vbNewLine
+            sSQL &= "  UPDATE [Debtor_ML] SET " & String.Join(", ", _sColumns.Select(Function(sColumn, i) "[" & sColumn & "] = " & lstValues(i))) & sWhere & vbNewLine
+            sSQL &= " ELSE" & vbNewLine
+            sSQL &= "  INSERT INTO [Debtor_ML] ([DebtorID], [LanguageID], [" & String.Join("], [", _sColumns) & "]) VALUES (" & typDebtor.ID & ", " & typConnection.chlHandler.Language.CurrentLanguageID & ", " & String.Join(", ", lstValues) & ")" & vbNewLine
+            If typConnection.dbcConnector.ExecTransaction(sSQL) Then Return True
+            typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return False
+    End Function
+
+End Class
