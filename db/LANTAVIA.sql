@@ -291,6 +291,35 @@ CREATE TABLE [UserGroup_FunctionGroup] (
 )
 GO
 
+-- The web users of a web function group (frmFunctionGroup).
+CREATE TABLE [WebUser] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [UserName] nvarchar(255) NULL,
+    [Password] nvarchar(255) NULL,
+    [DisplayName] nvarchar(255) NULL,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [LastUpdated] datetime NULL,
+    [HidePricing] int NOT NULL DEFAULT 0,
+    [ViewUserOwnConsignment] int NOT NULL DEFAULT 0,
+    [ConsignPrefixID] bigint NOT NULL DEFAULT 0,
+    [ReadOnlyWMS] int NOT NULL DEFAULT 0,
+    [ReadOnlyTMS] int NOT NULL DEFAULT 0,
+    [AllowAddressEdit] int NOT NULL DEFAULT 0,
+    [FunctionGroupID] bigint NOT NULL DEFAULT 0,
+    [FailedLoginAttempts] int NOT NULL DEFAULT 0,
+    [ShowOnlyLinkedReceiversFlag] int NOT NULL DEFAULT 0,
+    [ShowChildRecords] int NOT NULL DEFAULT 0,
+    [ReadOnlyIMS] int NOT NULL DEFAULT 0,
+    [LockWarehouse] int NOT NULL DEFAULT 0,
+    [SenderReceiverID] bigint NOT NULL DEFAULT 0,
+    [PasswordResetRequired] int NOT NULL DEFAULT 0,
+    [TwoFactorSecret] nvarchar(255) NULL,
+    [TwoFactorEnabled] int NOT NULL DEFAULT 0,
+    [ByPassMFA] int NOT NULL DEFAULT 0
+)
+GO
+
 -- ---------------------------------------------------------------- Pricing and preferences (004_DBStructure)
 
 CREATE TABLE [PricingHeader] (
@@ -922,6 +951,351 @@ CREATE TABLE [ProductCustomField] (
 )
 GO
 
+-- ---------------------------------------------------------------- Transport tables that pricing codes price by (004_DBStructure; types as the entity classes hold them)
+
+CREATE TABLE [ChargeZone] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [FromDepotID] bigint NOT NULL DEFAULT 0,
+    [ToDepotID] bigint NOT NULL DEFAULT 0,
+    [FromDeliveryZoneID] bigint NOT NULL DEFAULT 0,
+    [ToDeliveryZoneID] bigint NOT NULL DEFAULT 0,
+    [FromAreaID] bigint NOT NULL DEFAULT 0,
+    [ToAreaID] bigint NOT NULL DEFAULT 0,
+    [TransportModeID] bigint NOT NULL DEFAULT 0,
+    [FreightTypeID] bigint NOT NULL DEFAULT 0,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [TransitDays] int NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [ChargeZone_ML] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ChargeZoneID] bigint NOT NULL DEFAULT 0,
+    [LanguageID] bigint NOT NULL DEFAULT 0,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [RouteHeader] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [TotalKm] decimal(18,6) NOT NULL DEFAULT 0,
+    [IsLocal] int NOT NULL DEFAULT 0,
+    [DepotID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [Notes] nvarchar(max) NULL,
+    [LastUpdated] datetime NULL,
+    [LastUpdatedByID] bigint NOT NULL DEFAULT 0,
+    [CreatedDate] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [IsShipping] int NOT NULL DEFAULT 0,
+    [TripTime] decimal(18,6) NOT NULL DEFAULT 0,
+    [NonStandardFlag] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_Depot] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Name] nvarchar(255) NULL,
+    [ContactPerson] nvarchar(255) NULL,
+    [AddressID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [BranchID] bigint NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [LastUpdated] datetime NULL,
+    [UserDef1] nvarchar(255) NULL,
+    [UserDef2] nvarchar(255) NULL,
+    [UserDef3] nvarchar(255) NULL,
+    [UserDef4] nvarchar(255) NULL,
+    [RMWarehouseID] bigint NOT NULL DEFAULT 0,
+    [TimeZoneID] bigint NOT NULL DEFAULT 0,
+    [VirtualDepot] int NOT NULL DEFAULT 0,
+    [ControllingDepotID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_Depot_ML] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DepotID] bigint NOT NULL DEFAULT 0,
+    [LanguageID] bigint NOT NULL DEFAULT 0,
+    [Code] nvarchar(255) NULL,
+    [Name] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [PickupDeliveryArea] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [DepotID] bigint NOT NULL DEFAULT 0,
+    [DeliveryZoneID] bigint NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [LastUpdated] datetime NULL,
+    [UserDef1] nvarchar(255) NULL,
+    [UserDef2] nvarchar(255) NULL,
+    [UserDef3] nvarchar(255) NULL,
+    [UserDef4] nvarchar(255) NULL,
+    [OnforwardFlag] int NOT NULL DEFAULT 0,
+    [OnforwarderID] bigint NOT NULL DEFAULT 0,
+    [DepotFlag] int NOT NULL DEFAULT 0,
+    [SubcontractorID] bigint NOT NULL DEFAULT 0,
+    [DeliveryRunID] bigint NOT NULL DEFAULT 0,
+    [MetroLocationFlag] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PickupDeliveryArea_ML] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PickupDeliveryAreaID] bigint NOT NULL DEFAULT 0,
+    [LanguageID] bigint NOT NULL DEFAULT 0,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [SenderReceiver] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Name] nvarchar(255) NULL,
+    [ContactPerson] nvarchar(255) NULL,
+    [Notes] nvarchar(max) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [AddressID] bigint NOT NULL DEFAULT 0,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [CreditorID] bigint NOT NULL DEFAULT 0,
+    [PickupDeliveryAreaID] bigint NOT NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [UserDef1] nvarchar(255) NULL,
+    [UserDef2] nvarchar(255) NULL,
+    [UserDef3] nvarchar(255) NULL,
+    [UserDef4] nvarchar(255) NULL,
+    [DebtorDefault] int NOT NULL DEFAULT 0,
+    [CreditorDefault] int NOT NULL DEFAULT 0,
+    [SalesmanID] bigint NOT NULL DEFAULT 0,
+    [SalesAreaID] bigint NOT NULL DEFAULT 0,
+    [DealerID] bigint NOT NULL DEFAULT 0,
+    [DeliveryRunID] bigint NOT NULL DEFAULT 0,
+    [DropSequence] int NOT NULL DEFAULT 0,
+    [ChargeZoneID] bigint NOT NULL DEFAULT 0,
+    [FreightTypeID] bigint NOT NULL DEFAULT 0,
+    [PreDeliveryConfirmation] int NOT NULL DEFAULT 0,
+    [SalesWarehouseID] bigint NOT NULL DEFAULT 0,
+    [MergeBackOrdersFlag] int NOT NULL DEFAULT 0,
+    [SubcontractorChargeAccountID] bigint NOT NULL DEFAULT 0,
+    [SubcontractorCalculationAccountID] bigint NOT NULL DEFAULT 0,
+    [SenderReceiverGroupID] bigint NOT NULL DEFAULT 0,
+    [DirectDeliveryFlag] int NOT NULL DEFAULT 0,
+    [ConsignmentPickupOptionID] bigint NOT NULL DEFAULT 0,
+    [VendorNumber] nvarchar(255) NULL,
+    [ExciseDoesNotApply] int NOT NULL DEFAULT 0,
+    [SpecialInstructions] nvarchar(255) NULL,
+    [HandUnloadFlag] int NOT NULL DEFAULT 0,
+    [TailLiftFlag] int NOT NULL DEFAULT 0,
+    [DangerousGoodsFlag] int NOT NULL DEFAULT 0,
+    [DefaultFileLocation] nvarchar(255) NULL,
+    [LastUpdated] datetime NULL,
+    [UpdatedByID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SenderReceiver_ML] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Name] nvarchar(255) NULL,
+    [ContactPerson] nvarchar(255) NULL,
+    [Notes] nvarchar(max) NULL,
+    [UserDef1] nvarchar(255) NULL,
+    [UserDef2] nvarchar(255) NULL,
+    [UserDef3] nvarchar(255) NULL,
+    [UserDef4] nvarchar(255) NULL,
+    [SenderReceiverID] bigint NOT NULL DEFAULT 0,
+    [LanguageID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_Subcontractor] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CreditorID] bigint NOT NULL DEFAULT 0,
+    [AdminFeePercentage] decimal(18,6) NOT NULL DEFAULT 0,
+    [Licence] nvarchar(255) NULL,
+    [ExpiryDate] datetime NULL,
+    [VehicleMake] nvarchar(255) NULL,
+    [VehicleModel] nvarchar(255) NULL,
+    [VehicleYear] nvarchar(255) NULL,
+    [VehicleRegistration] nvarchar(255) NULL,
+    [VehicleRadioSerialNo] nvarchar(255) NULL,
+    [VehicleCom] nvarchar(255) NULL,
+    [Incorporated] int NOT NULL DEFAULT 0,
+    [CostCalculationMethodPID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [WebAddress] nvarchar(255) NULL,
+    [ConsignmentLabelFormatID] bigint NOT NULL DEFAULT 0,
+    [RequiresFreightDimensions] int NOT NULL DEFAULT 0,
+    [ConnotePrefix] nvarchar(255) NULL,
+    [ConnoteNumberLength] int NOT NULL DEFAULT 0,
+    [ConnoteNumberStartAt] bigint NOT NULL DEFAULT 0,
+    [RequiresPackageWeight] int NOT NULL DEFAULT 0,
+    [ServiceCodeID] bigint NOT NULL DEFAULT 0,
+    [PostagePaid] int NOT NULL DEFAULT 0,
+    [DoNotAutoPrintLabels] int NOT NULL DEFAULT 0,
+    [LabelPrinterName] nvarchar(255) NULL,
+    [ImportConsignmentCost] int NOT NULL DEFAULT 0,
+    [APITypeID] bigint NOT NULL DEFAULT 0,
+    [AccountNumber] nvarchar(255) NULL,
+    [TrackAndTraceURL] nvarchar(255) NULL,
+    [UseOwnLabels] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_SubcontractorZone] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SubcontractorID] bigint NOT NULL DEFAULT 0,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [UpdatedByID] bigint NOT NULL DEFAULT 0,
+    [DateUpdated] datetime NULL,
+    [TransitDays] decimal(18,6) NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_Driver] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [EmployeeNo] nvarchar(255) NULL,
+    [Name] nvarchar(255) NULL,
+    [DepotID] bigint NOT NULL DEFAULT 0,
+    [LicenseTypeID] bigint NOT NULL DEFAULT 0,
+    [CategoryID] bigint NOT NULL DEFAULT 0,
+    [Position] nvarchar(255) NULL,
+    [Comments] nvarchar(255) NULL,
+    [EmployeeNotes] nvarchar(max) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [LastUpdated] datetime NULL,
+    [EmployeeGroupID] bigint NOT NULL DEFAULT 0,
+    [StartDate] datetime NULL,
+    [EndDate] datetime NULL,
+    [Salary] float NOT NULL DEFAULT 0,
+    [Allowance] float NOT NULL DEFAULT 0,
+    [ContractID] bigint NOT NULL DEFAULT 0,
+    [AddressID] bigint NOT NULL DEFAULT 0,
+    [TelephoneNo] nvarchar(255) NULL,
+    [AltPhoneNo] nvarchar(255) NULL,
+    [EmailAddress] nvarchar(255) NULL,
+    [LicenseStateID] bigint NOT NULL DEFAULT 0,
+    [LicenseExpiryDate] datetime NULL,
+    [LicenseCheckDate] datetime NULL,
+    [DOB] datetime NULL,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [MedCheckIntervalID] bigint NOT NULL DEFAULT 0,
+    [MedicalOKFlag] int NOT NULL DEFAULT 0,
+    [LastMedicalDate] datetime NULL,
+    [NextMedicalDue] datetime NULL,
+    [MedicalNotes] nvarchar(max) NULL,
+    [IndustryBFMAccr] int NOT NULL DEFAULT 0,
+    [AccreditationNo] nvarchar(255) NULL,
+    [AccreditationCourseID] bigint NOT NULL DEFAULT 0,
+    [DateIndustryAccred] datetime NULL,
+    [CompanyBFMAccr] int NOT NULL DEFAULT 0,
+    [DateCompanyAccred] datetime NULL,
+    [LicenceNo] nvarchar(255) NULL,
+    [GPSDriverID] nvarchar(255) NULL,
+    [GPSPinCode] nvarchar(255) NULL,
+    [GPSLastUpdated] datetime NULL,
+    [Surname] nvarchar(255) NULL,
+    [FirstName] nvarchar(255) NULL,
+    [SubcontractorID] bigint NOT NULL DEFAULT 0,
+    [HourlyRate] decimal(18,6) NOT NULL DEFAULT 0,
+    [LoginQuSetID] bigint NOT NULL DEFAULT 0,
+    [LogoffQuSetID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_Driver_ML] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [EmployeeNo] nvarchar(255) NULL,
+    [Name] nvarchar(255) NULL,
+    [Position] nvarchar(255) NULL,
+    [Comments] nvarchar(255) NULL,
+    [EmployeeNotes] nvarchar(max) NULL,
+    [DriverID] bigint NOT NULL DEFAULT 0,
+    [LanguageID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_VehicleType] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [PrimeMoverFlag] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_VehicleType_ML] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [VehicleTypeID] bigint NOT NULL DEFAULT 0,
+    [LanguageID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ExtraCharge] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [GLAccountID] bigint NOT NULL DEFAULT 0,
+    [TypeID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUpdatedUserID] bigint NOT NULL DEFAULT 0,
+    [NonEditable] int NOT NULL DEFAULT 0,
+    [ApplyFuelLevy] int NOT NULL DEFAULT 0,
+    [ApplyToMinimum] int NOT NULL DEFAULT 0,
+    [PricingCodePID] bigint NOT NULL DEFAULT 0,
+    [UseCostCentreFlag] int NOT NULL DEFAULT 0,
+    [ManualServiceFlag] int NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [ExtraCharge_ML] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ExtraChargeID] bigint NOT NULL DEFAULT 0,
+    [LanguageID] bigint NOT NULL DEFAULT 0,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [WMS_Principal] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CustomerID] bigint NOT NULL DEFAULT 0,
+    [AllowPickSlipWithoutStock] int NOT NULL DEFAULT 0,
+    [DespatchLabelMELNEREXFormID] bigint NOT NULL DEFAULT 0,
+    [CycleCountLength] int NOT NULL DEFAULT 0,
+    [UseCycleCounting] int NOT NULL DEFAULT 0,
+    [DespatchDocketFormatID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [WMS_BinClass] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL
+)
+GO
+
 -- ---------------------------------------------------------------- Finance and manufacturing (004_DBStructure; types as the entity classes hold them)
 
 CREATE TABLE [Shift] (
@@ -941,6 +1315,150 @@ CREATE TABLE [Shift] (
     [Friday] int NOT NULL DEFAULT 0,
     [Saturday] int NOT NULL DEFAULT 0,
     [Sunday] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [Debtor] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DebtorNo] nvarchar(255) NULL,
+    [DebtorName] nvarchar(255) NULL,
+    [PostalAddressID] bigint NOT NULL DEFAULT 0,
+    [PostalBranchID] bigint NOT NULL DEFAULT 0,
+    [PostalContactPerson] nvarchar(255) NULL,
+    [OperationalAddressID] bigint NOT NULL DEFAULT 0,
+    [OperationalBranchID] bigint NOT NULL DEFAULT 0,
+    [OperationalContactPerson] nvarchar(255) NULL,
+    [OperationalSame] int NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [TermsID] bigint NOT NULL DEFAULT 0,
+    [CreditTypeID] bigint NOT NULL DEFAULT 0,
+    [CreditLimit] float NOT NULL DEFAULT 0,
+    [GroupCreditLimit] int NOT NULL DEFAULT 0,
+    [AccountStatusID] bigint NOT NULL DEFAULT 0,
+    [CreditorAppicationlOnFile] int NOT NULL DEFAULT 0,
+    [TaxExemptFlag] int NOT NULL DEFAULT 0,
+    [TaxExempt] nvarchar(255) NULL,
+    [SalesDiscountPercentage] float NOT NULL DEFAULT 0,
+    [SettlementDiscountPercentage] float NOT NULL DEFAULT 0,
+    [IsParent] int NOT NULL DEFAULT 0,
+    [ParentID] bigint NOT NULL DEFAULT 0,
+    [CreditCheck] int NOT NULL DEFAULT 0,
+    [PricingCodeID] bigint NOT NULL DEFAULT 0,
+    [ProofOfDelivery] int NOT NULL DEFAULT 0,
+    [MinimumOrderValue] float NOT NULL DEFAULT 0,
+    [OrderNoRequired] int NOT NULL DEFAULT 0,
+    [Partial_BackOrder] int NOT NULL DEFAULT 0,
+    [InvoiceTypeID] bigint NOT NULL DEFAULT 0,
+    [PrintInvoice] int NOT NULL DEFAULT 0,
+    [InvoiceMethodID] bigint NOT NULL DEFAULT 0,
+    [PaymentDetailID] bigint NOT NULL DEFAULT 0,
+    [StatementPrint] int NOT NULL DEFAULT 0,
+    [SalesGroupID] bigint NOT NULL DEFAULT 0,
+    [SalesManID] bigint NOT NULL DEFAULT 0,
+    [SalesAreaID] bigint NOT NULL DEFAULT 0,
+    [CustomGroupID] bigint NOT NULL DEFAULT 0,
+    [DateOpened] datetime NULL,
+    [DateClosed] datetime NULL,
+    [DateReceivership] datetime NULL,
+    [CurrencyID] bigint NOT NULL DEFAULT 0,
+    [UserDef1] nvarchar(255) NULL,
+    [UserDef2] nvarchar(255) NULL,
+    [UserDef3] nvarchar(255) NULL,
+    [UserDef4] nvarchar(255) NULL,
+    [ABN] nvarchar(255) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [LastUpdated] datetime NULL,
+    [CurrentBalance] float NOT NULL DEFAULT 0,
+    [InsuranceFlag] int NOT NULL DEFAULT 0,
+    [InsuranceChargeType] bigint NOT NULL DEFAULT 0,
+    [ApplyDGRateFlag] int NOT NULL DEFAULT 0,
+    [ApplyDGRateChargeType] bigint NOT NULL DEFAULT 0,
+    [DebtorPricingMethod] bigint NOT NULL DEFAULT 0,
+    [CostCentreID] bigint NOT NULL DEFAULT 0,
+    [DefaultBank] nvarchar(255) NULL,
+    [DefaultBSB] nvarchar(255) NULL,
+    [TaxTypeID] bigint NOT NULL DEFAULT 0,
+    [FranchiseID] bigint NOT NULL DEFAULT 0,
+    [DaysLateAllowed] int NOT NULL DEFAULT 0,
+    [DaysEarlyAllowed] int NOT NULL DEFAULT 0,
+    [PercUnderAllowed] decimal(18,6) NOT NULL DEFAULT 0,
+    [PercOverAllowed] decimal(18,6) NOT NULL DEFAULT 0,
+    [CN_Line_CubicMandatory] int NOT NULL DEFAULT 0,
+    [CN_Line_WeightMandatory] int NOT NULL DEFAULT 0,
+    [AutoPrintEDIConsignment] int NOT NULL DEFAULT 0,
+    [AttachConnoteListToInvoiceEmail] int NOT NULL DEFAULT 0,
+    [OverseasDebtor] int NOT NULL DEFAULT 0,
+    [InvoiceIntervalID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentPricingMethod] bigint NOT NULL DEFAULT 0,
+    [WeightBasicChargeMethod] bigint NOT NULL DEFAULT 0,
+    [CompBranch] nvarchar(255) NULL,
+    [Logo] nvarchar(255) NULL,
+    [UseLogoOnDespatchDoc] int NOT NULL DEFAULT 0,
+    [DespatchCopyNames] nvarchar(255) NULL,
+    [OverrideDefaultDespatchCopyNames] int NOT NULL DEFAULT 0,
+    [DeliveryRunID] bigint NOT NULL DEFAULT 0,
+    [AltCustomerGroupID] bigint NOT NULL DEFAULT 0,
+    [AutoPrintConsignment] int NOT NULL DEFAULT 0,
+    [ConsignPrinterName] nvarchar(255) NULL,
+    [AutoPrintConsignLabel] int NOT NULL DEFAULT 0,
+    [LabelPrinterName] nvarchar(255) NULL,
+    [ItemCommodityID] bigint NOT NULL DEFAULT 0,
+    [PalletCommodityID] bigint NOT NULL DEFAULT 0,
+    [UseLogoDangerousGoodsDoc] int NOT NULL DEFAULT 0,
+    [CustomMessageDG] nvarchar(255) NULL,
+    [UseCustomMessageDG] int NOT NULL DEFAULT 0,
+    [FixedPricingDate] datetime NULL,
+    [DeliverySequenceInRun] int NOT NULL DEFAULT 0,
+    [DocumentCopies] int NOT NULL DEFAULT 0,
+    [StockReturnOnHold] int NOT NULL DEFAULT 0,
+    [TradingName] nvarchar(255) NULL,
+    [DelivDocPrintPickFees] int NOT NULL DEFAULT 0,
+    [DelivDocPrintFreightCharges] int NOT NULL DEFAULT 0,
+    [DelivDocPrintProductSell] int NOT NULL DEFAULT 0,
+    [MinShelfLifePerc] int NOT NULL DEFAULT 0,
+    [ConsignBarcodeFmtID] bigint NOT NULL DEFAULT 0,
+    [PromptAddConsignments] int NOT NULL DEFAULT 0,
+    [ShowSKUInInvoiceAttachment] int NOT NULL DEFAULT 0,
+    [WMSInvoicePrintingFormatID] bigint NOT NULL DEFAULT 0,
+    [WMSInvoiceEmailFormatID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentPickupOptionID] bigint NOT NULL DEFAULT 0,
+    [AttachInvoiceSummary] int NOT NULL DEFAULT 0,
+    [StatementOutstandingInvOnly] int NOT NULL DEFAULT 0,
+    [InvoiceParent] int NOT NULL DEFAULT 0,
+    [FreeStorageDays] int NOT NULL DEFAULT 0,
+    [MinTrolleyLevel] int NOT NULL DEFAULT 0,
+    [UseDebtorRateOnlyFlag] int NOT NULL DEFAULT 0,
+    [SundryFlag] int NOT NULL DEFAULT 0,
+    [SupportFeeIncasePerc] decimal(18,6) NOT NULL DEFAULT 0,
+    [ExternalIdentifier] nvarchar(255) NULL,
+    [RequireEPGFlag] int NOT NULL DEFAULT 0,
+    [EDIResponseNonImported] int NOT NULL DEFAULT 0,
+    [AllowConsolidatedPricing] int NOT NULL DEFAULT 0,
+    [FinancedFlag] int NOT NULL DEFAULT 0,
+    [FinanceBankAccountID] bigint NOT NULL DEFAULT 0,
+    [BillingAccount] nvarchar(255) NULL,
+    [DefaultFileLocation] nvarchar(255) NULL,
+    [WMSReferenceNumber] nvarchar(255) NULL,
+    [TMSReferenceNumber] nvarchar(255) NULL,
+    [PickupCutOffTime] datetime NULL
+)
+GO
+
+CREATE TABLE [Debtor_ML] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [LanguageID] bigint NOT NULL DEFAULT 0,
+    [DebtorNo] nvarchar(255) NULL,
+    [DebtorName] nvarchar(255) NULL,
+    [PostalContactPerson] nvarchar(255) NULL,
+    [OperationalContactPerson] nvarchar(255) NULL,
+    [Notes] nvarchar(max) NULL,
+    [TaxExempt] nvarchar(255) NULL,
+    [UserDef1] nvarchar(255) NULL,
+    [UserDef2] nvarchar(255) NULL,
+    [UserDef3] nvarchar(255) NULL,
+    [UserDef4] nvarchar(255) NULL,
+    [CompBranch] nvarchar(255) NULL
 )
 GO
 
@@ -1456,6 +1974,131 @@ CREATE TABLE [SMSTemplate] (
     [ReceiverTelephoneTypeID] bigint NOT NULL DEFAULT 0,
     [SMSSetupID] bigint NOT NULL DEFAULT 0,
     [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+-- ---------------------------------------------------------------- Server tasks: print requests, SMS log, journal sync, stored documents (004_DBStructure)
+
+CREATE TABLE [PrintRequest] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DocumentID] bigint NOT NULL DEFAULT 0,
+    [DocumentType] int NOT NULL DEFAULT 0,
+    [RequestDate] datetime NULL,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [PrinterID] bigint NOT NULL DEFAULT 0,
+    [PrinterAreaID] bigint NOT NULL DEFAULT 0,
+    [Copies] int NOT NULL DEFAULT 0,
+    [DocumentLineID] bigint NOT NULL DEFAULT 0,
+    [FromItemNo] int NOT NULL DEFAULT 0,
+    [ToItemNo] int NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUpdatedBy] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SMSLog] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DocumentTypeID] bigint NOT NULL DEFAULT 0,
+    [DocumentID] bigint NOT NULL DEFAULT 0,
+    [DocumentNo] nvarchar(255) NULL,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [CreateByID] bigint NOT NULL DEFAULT 0,
+    [CreateDate] datetime NULL,
+    [Message] nvarchar(255) NULL,
+    [ErrorMessage] nvarchar(255) NULL,
+    [DocumentID_2] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SyncConfig] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ClassName] nvarchar(255) NULL,
+    [SyncDirectionParamID] bigint NOT NULL DEFAULT 0,
+    [SyncRequestDateTime] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [LastGetSyncDateTime] datetime NULL,
+    [LastGetSyncGUID] nvarchar(50) NULL,
+    [LastPostSyncDateTime] datetime NULL,
+    [LastPostSyncGUID] nvarchar(50) NULL,
+    [LastPostSyncID] bigint NOT NULL DEFAULT 0,
+    [LastGetSyncID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [GUID] nvarchar(50) NULL,
+    [ChunkSizeGET] int NOT NULL DEFAULT 0,
+    [ChunkSizePOST] int NOT NULL DEFAULT 0,
+    [WarehouseId] bigint NOT NULL DEFAULT 0,
+    [UpdateDateTimeOffset] datetime NULL,
+    [SyncInterval] decimal(18,6) NOT NULL DEFAULT 0,
+    [SyncStatus] int NOT NULL DEFAULT 0,
+    [LastSyncDateTime] datetime NULL,
+    [LastSyncGUID] nvarchar(50) NULL
+)
+GO
+
+CREATE TABLE [SyncConfigProcess] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SyncConfigId] bigint NOT NULL DEFAULT 0,
+    [HostId] bigint NOT NULL DEFAULT 0,
+    [RunModeId] bigint NOT NULL DEFAULT 0,
+    [SequenceNo] int NOT NULL DEFAULT 0,
+    [MethodName] nvarchar(255) NULL,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [SyncLog] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SyncConfigID] bigint NOT NULL DEFAULT 0,
+    [SyncDateTime] datetime NULL,
+    [Result] bigint NOT NULL DEFAULT 0,
+    [RecordsUpdated] bigint NOT NULL DEFAULT 0,
+    [Message] nvarchar(255) NULL,
+    [LastSyncDateTime] datetime NULL
+)
+GO
+
+CREATE TABLE [SyncLogStatus] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ClassName] nvarchar(255) NULL,
+    [SyncRequestDateTime] datetime NULL,
+    [LastGetSyncDateTime] datetime NULL,
+    [LastGetSyncGUID] nvarchar(50) NULL,
+    [WarehouseID] int NOT NULL DEFAULT 0,
+    [SyncStatus] int NOT NULL DEFAULT 0,
+    [LastPostSyncDateTime] datetime NULL,
+    [LastPostSyncGUID] nvarchar(50) NULL,
+    [SyncConfigID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SyncFixScripts] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Name] nvarchar(255) NULL,
+    [SQLStatement] nvarchar(255) NULL,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [DateEntered] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [LastExecuted] datetime NULL,
+    [Notes] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [DocumentStorage] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Description] nvarchar(255) NULL,
+    [Filename] nvarchar(255) NULL,
+    [Filename_System] nvarchar(255) NULL,
+    [Notes] nvarchar(max) NULL,
+    [CategoryID] bigint NOT NULL DEFAULT 0,
+    [ReferenceTypeID] bigint NOT NULL DEFAULT 0,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [VersionNo] nvarchar(255) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [LastUpdated] datetime NULL,
+    [UserID] bigint NOT NULL DEFAULT 0
 )
 GO
 

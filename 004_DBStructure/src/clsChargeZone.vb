@@ -3,6 +3,15 @@
 ''' by its pickup and delivery depots, or by its sender and receiver areas.
 ''' </summary>
 Public Class clsChargeZone
+    Implements AdvancedTextBox.iGetDetails
+
+    ''' <summary>
+    ''' The zone's ID, code and description, found by ID, code or description as eSearch says.
+    ''' </summary>
+    Public Function GetDetails(ByRef lID As Long, ByRef sCode As String, ByRef sDescription As String, ByVal sSearch1 As String, ByVal sSearch2 As String,
+                               ByVal eSearch As AdvancedTextBox.eSearchField, ByVal chlHandler As CentralHandlerLibrary.Handler) As Boolean Implements AdvancedTextBox.iGetDetails.GetDetails
+        Return clsCommonFunctions.GetDetail(lID, sCode, sDescription, eSearch, "ChargeZone", "Code", "Description", False, "", chlHandler)
+    End Function
 
     ''' <summary>
     ''' The zone with this ID; a new zone (ID 0) when none.

@@ -458,4 +458,24 @@ Partial Public Class clsConsignment : Implements iGetDetails
 #End Region
 
 
+  ''' <summary>
+  ''' Queues the printing of the consignment note for a consignment that came in by import (an EDI
+  ''' file picked up from the manifest inbox: ConsignImported set), for the current user. Other
+  ''' consignments are left alone. With bWithinTxn the request is written in the caller's open
+  ''' transaction.
+  ''' </summary>
+  Public Shared Function CreatePrintRequestForEDIConsignment(ByVal lConsignmentID As Long, ByVal typConnection As IConnectionVars, ByVal bWithinTxn As Boolean) As Boolean
+    Try
+      Dim dtsConsignment As DataSet = typConnection.dbcConnector.GetDataSet("SELECT ConsignImported FROM TMS_Consignment WHERE ID = " & lConsignmentID)
+      If typConnection.dbcConnector.DatasetIsEmpty(dtsConsignment) <> TrueFalseErrorType.False OrElse Val(dtsConsignment.Tables(0).Rows(0)(0).ToString) = 0 Then Return True
+      Dim typPrintRequest As New cls_PrintRequest With {.DocumentType = EnumPrintRequestDocumentType.Consignment, .DocumentID = lConsignmentID, .UserID = typConnection.chlHandler.UserID}
+      If bWithinTxn Then Return typConnection.dbcConnector.ExecTransaction(clsPrintRequest.GetSQL_Insert_PrintRequest(typPrintRequest, typConnection))
+      Return clsPrintRequest.InsertPrintRequest(typPrintRequest, typConnection)
+    Catch excError As Exception
+      typConnection.chlHandler.Err_Handler(Reflection.MethodInfo.GetCurrentMethod.Name, excError, MsgBoxStyle.Critical)
+      Return False
+    End Try
+  End Function
+
+
 End Class

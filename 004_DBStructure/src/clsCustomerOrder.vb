@@ -616,6 +616,56 @@ Partial Public Class clsCustomerOrder
         Return 0
     End Function
 
+    ''' <summary>
+    ''' Sets each line's SOHQtyAllocated from its batch lines and its ShortStockFlag (allocated less
+    ''' than its SOH quantity); an order still at an allocation status (Allocated, PartiallyAllocated,
+    ''' AWAITING_STOCK) moves to the one its lines now give.
+    ''' </summary>
+    Public Shared Sub PopulateAllocationsAndStatus(ByVal typCustomerOrder As cls_CustomerOrder, ByVal typConnection As IConnectionVars)
+        Try
+            Dim dTotalRequired As Double = 0
+            Dim dTotalAllocated As Double = 0
+            For Each typLine As cls_CustomerOrderLine In typCustomerOrder.CustomerOrderLines
+                If typLine.BatchDetailLines IsNot Nothing AndAlso typLine.BatchDetailLines.Count > 0 Then
+                    typLine.SOHQtyAllocated = typLine.BatchDetailLines.Sum(Function(typBatch) typBatch.SOHQtyAllocated)
+                End If
+                typLine.ShortStockFlag = If(typLine.SOHQtyAllocated < typLine.SOHQuantity, YesNoType.Yes, YesNoType.No)
+                dTotalRequired += typLine.SOHQuantity
+                dTotalAllocated += Math.Min(typLine.SOHQtyAllocated, typLine.SOHQuantity)
+            Next
+
+            Dim lstAllocationStatuses As New List(Of Long) From {
+                clsCustomerOrderPhysicalStatusVariables.GetStatusID(eCustOrdPhysicalStatus.Allocated, typConnection),
+                clsCustomerOrderPhysicalStatusVariables.GetStatusID(eCustOrdPhysicalStatus.PartiallyAllocated, typConnection),
+                clsCustomerOrderPhysicalStatusVariables.GetStatusID(eCustOrdPhysicalStatus.AWAITING_STOCK, typConnection)}
+            If typCustomerOrder.OperationalStatusID = 0 OrElse Not lstAllocationStatuses.Contains(typCustomerOrder.OperationalStatusID) Then Exit Sub
+            If dTotalAllocated >= dTotalRequired Then
+                typCustomerOrder.OperationalStatusID = lstAllocationStatuses(0)
+            ElseIf dTotalAllocated > 0 Then
+                typCustomerOrder.OperationalStatusID = lstAllocationStatuses(1)
+            Else
+                typCustomerOrder.OperationalStatusID = lstAllocationStatuses(2)
+            End If
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+    End Sub
+
+    ''' <summary>The order's number as OrderNo-BackOrderNo ("" when there is no such order).</summary>
+    Public Shared Function GetCustomerOrderNumber(ByVal lCustomerOrderID As Long, ByVal typConnection As IConnectionVars) As String
+        Try
+            Dim dtsOrder As DataSet = typConnection.dbcConnector.GetDataSet("SELECT [OrderNo], [BackOrderNo] FROM [CustomerOrder] WHERE [ID] = " & lCustomerOrderID)
+            If typConnection.dbcConnector.DatasetIsEmpty(dtsOrder) = TrueFalseErrorType.False Then
+                With dtsOrder.Tables(0).Rows(0)
+                    Return .Item("OrderNo").ToString & If(.Item("BackOrderNo").ToString = "", "", "-" & .Item("BackOrderNo").ToString)
+                End With
+            End If
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return ""
+    End Function
+
 #End Region
 
 

@@ -54,4 +54,51 @@ Public Class clsPackage
         Return False
     End Function
 
+    ''' <summary>
+    ''' Saves each package of a document (lDocumentID of type eDocType: the one its lines came from)
+    ''' with its lines ([WMS_PackageLine]); new packages and lines take their new IDs. In the open
+    ''' transaction when bWithinTxn, else in one of its own. False on the first failure.
+    ''' </summary>
+    Public Shared Function SavePackages(ByVal lstPackages As List(Of cls_WMS_Package), ByVal lDocumentID As Long, ByVal eDocType As ePackageDocType,
+                                        ByVal typConnection As IConnectionVars, ByVal dteMovementDate As Date, ByVal bWithinTxn As Boolean) As Boolean
+        Dim bOK As Boolean = True
+        Try
+            If Not bWithinTxn Then typConnection.dbcConnector.BeginTransaction()
+            For Each typPackage As cls_WMS_Package In lstPackages
+                bOK = UpdateWMS_Package(typPackage, True, typConnection, dteMovementDate)
+                If Not bOK Then Exit For
+                If typPackage.PackageLines Is Nothing Then Continue For
+                For Each typLine As cls_WMS_PackageLine In typPackage.PackageLines
+                    typLine.PackageID = typPackage.ID
+                    Dim htParameters As New Hashtable From {
+                        {"@PackageID", typLine.PackageID}, {"@ProductID", typLine.ProductID}, {"@SerialBatch", If(typLine.SerialBatch, "")},
+                        {"@Quantity", typLine.Quantity}, {"@GradeID", typLine.GradeID}, {"@ChildPackageID", typLine.ChildPackageID},
+                        {"@UseByDate", If(typLine.UseByDate = Date.MinValue, CObj(DBNull.Value), typLine.UseByDate)},
+                        {"@MfgDate", If(typLine.MfgDate = Date.MinValue, CObj(DBNull.Value), typLine.MfgDate)}}
+                    If typLine.ID > 0 Then
+                        htParameters("@ID") = typLine.ID
+                        bOK = typConnection.dbcConnector.ExecTransaction("UPDATE [WMS_PackageLine] SET [PackageID] = @PackageID, [ProductID] = @ProductID, [SerialBatch] = @SerialBatch, " &
+                                                                         " [Quantity] = @Quantity, [GradeID] = @GradeID, [ChildPackageID] = @ChildPackageID, [UseByDate] = @UseByDate, [MfgDate] = @MfgDate WHERE [ID] = @ID", htParameters)
+                    Else
+                        bOK = typConnection.dbcConnector.ExecTransaction("INSERT INTO [WMS_PackageLine] ([PackageID], [ProductID], [SerialBatch], [Quantity], [GradeID], [ChildPackageID], [UseByDate], [MfgDate]) " &
+                                                                         " VALUES (@PackageID, @ProductID, @SerialBatch, @Quantity, @GradeID, @ChildPackageID, @UseByDate, @MfgDate)", htParameters)
+                        If bOK Then typLine.ID = typConnection.dbcConnector.Identity
+                    End If
+                    If Not bOK Then Exit For
+                    typLine.OrigQuantity = typLine.Quantity
+                Next
+                If Not bOK Then Exit For
+            Next
+            If Not bWithinTxn Then
+                If bOK Then bOK = typConnection.dbcConnector.CommitTransaction()
+                If Not bOK Then typConnection.dbcConnector.RollbackTransaction()
+            End If
+        Catch ex As Exception
+            If Not bWithinTxn Then typConnection.dbcConnector.RollbackTransaction()
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+            bOK = False
+        End Try
+        Return bOK
+    End Function
+
 End Class

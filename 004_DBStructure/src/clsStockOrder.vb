@@ -447,6 +447,220 @@ Partial Public Class clsStockOrder
         Return False
     End Function
 
+    ''' <summary>
+    ''' Creates, in the caller's open transaction, the pickup consignment of an order that requires
+    ''' pickup: from the principal's address to the receiving warehouse, one line per order line,
+    ''' raised. The order keeps it in ConsignmentID and _NewConsignment (repriced by the caller).
+    ''' An order already linked to a consignment is left as it is.
+    ''' </summary>
+    Private Shared Function CreateConsignment(typStockOrder As cls_StockOrder, typConnection As LANTAVIA.Interfaces.IConnectionVars) As Boolean
+        Try
+            If typStockOrder.ConsignmentID > 0 Then Return True
+            If typStockOrder._DebtorID = 0 Then PopulateCustomer(typStockOrder, typConnection)
+
+            Dim typConsignment As New cls_TMS_Consignment
+            Dim lstLines As New List(Of cls_TMS_ConsignmentLine)
+            With typConsignment
+                .Consignment_Date = If(typStockOrder.PickupDate > Date.MinValue, typStockOrder.PickupDate, Today)
+                .PickupDate = .Consignment_Date
+                .DebtorID = typStockOrder._DebtorID
+                .CustomerReference = typStockOrder.OrderNo & If(typStockOrder.BackOrderNo = "", "", "-" & typStockOrder.BackOrderNo)
+                .Consignment_Reference = typStockOrder.Reference
+                .SenderAddressID = typStockOrder.PrincipalAddressID
+                If typStockOrder.PrincipalAddress IsNot Nothing Then .SenderAddress = typStockOrder.PrincipalAddress
+                .SenderName = typStockOrder.PrincipalName
+                .SenderContactName = typStockOrder.PrincipalContact
+                .SenderTelephoneNo = typStockOrder.PrincipalTelephone
+                .ReceiverAddressID = typStockOrder.ReceiverAddressID
+                If typStockOrder.ReceiverAddress IsNot Nothing Then .ReceiverAddress = typStockOrder.ReceiverAddress
+                .ReceiverName = typStockOrder.ReceiverName
+                .ReceiverContactName = typStockOrder.ReceiverContact
+                .ReceiverTelephoneNo = typStockOrder.ReceiverTelephone
+                .PickupFlag = YesNoType.Yes
+                .DeliveryFlag = YesNoType.Yes
+                .Instructions = typStockOrder.Instructions
+                .ChargeZoneID = typStockOrder.ChargeZoneID
+                .FinancialStatusID = Val(clsConsignmentFinancialStatusVar.GetValue(eConsignFinStatus.Raised, ReturnTypes.ID, typConnection))
+                .PhysicalStatusID = Val(clsConsignmentStatusVar.GetValue(eConsignOperStatus.Raised, ReturnTypes.ID, typConnection))
+                .EnteredByID = typConnection.chlHandler.UserID
+                .DateEntered = Now()
+                .LastUserID = typConnection.chlHandler.UserID
+                .LastUpdated = Now()
+            End With
+            For Each typLine As cls_StockOrderLine In typStockOrder.StockOrderLines
+                If typLine._IsDeleted OrElse typLine.QtyOrdered <= 0 Then Continue For
+                lstLines.Add(New cls_TMS_ConsignmentLine With {
+                    .ProductID = typLine.ProductID, .StockOrderLineID = typLine.ID, .Items = CDec(typLine.QtyOrdered), .UnitQty = CDec(typLine.QtyOrdered),
+                    .Weight = CDbl(typLine._ProductWeight) * typLine.QtyOrdered, .Cubic = CDbl(typLine._ProductVolume) * typLine.QtyOrdered,
+                    .Description = typLine.ProductDesc, .Reference = typLine.LineNumber})
+            Next
+            typConsignment.ConsignmentLines = lstLines.ToArray
+            clsConsignment.PopulateAreaDepots(typConsignment, typConnection, False)
+            typConsignment.DeliveryDate = clsConsignment.GetDeliveryDate(typConsignment, typConnection, Date.MinValue)
+
+            If Not clsConsignment.InsertConsignment(typConsignment, typConnection, True) Then Return False
+
+            typStockOrder.ConsignmentID = typConsignment.ID
+            typStockOrder._NewConsignment = typConsignment
+            Dim htParameters As New Hashtable From {{"@ConsignmentID", typConsignment.ID}, {"@ID", typStockOrder.ID}}
+            Return typConnection.dbcConnector.ExecTransaction("UPDATE [StockOrder] SET [ConsignmentID] = @ConsignmentID WHERE [ID] = @ID", htParameters)
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' True when the order has stock received into its warehouse's cross-dock bin
+    ''' (WMS_Warehouse.CrossDockBinLocationID), False when not, Error when the query fails.
+    ''' </summary>
+    Public Shared Function DoesStockOrderHaveCrossDockBin(lStockOrderID As Long, typConnection As LANTAVIA.Interfaces.IConnectionVars) As TrueFalseErrorType
+        Try
+            Dim sSQL As String = "SELECT TOP 1 [StockOrderBatchDetail].[ID] FROM [StockOrderBatchDetail] " &
+                                 " INNER JOIN [StockOrder] ON [StockOrder].[ID] = [StockOrderBatchDetail].[StockOrderID] " &
+                                 " INNER JOIN [WMS_Warehouse] ON [WMS_Warehouse].[ID] = [StockOrder].[WarehouseID] " &
+                                 " WHERE [StockOrderBatchDetail].[StockOrderID] = " & lStockOrderID & " AND [StockOrderBatchDetail].[QtyReceived] <> 0 " &
+                                 " AND [WMS_Warehouse].[CrossDockBinLocationID] > 0 AND [StockOrderBatchDetail].[BinLocationID] = [WMS_Warehouse].[CrossDockBinLocationID] "
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+            Dim eResult As TrueFalseErrorType = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
+            Select Case eResult
+                Case TrueFalseErrorType.False
+                    Return TrueFalseErrorType.True
+                Case TrueFalseErrorType.True
+                    Return TrueFalseErrorType.False
+            End Select
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return TrueFalseErrorType.Error
+    End Function
+
+    ''' <summary>
+    ''' Creates, in the caller's open transaction, the customer order that sends on what the order
+    ''' received into its warehouse's cross-dock bin: one line per product received there, for the
+    ''' customer order the stock order was raised for (its customer and destination) or else the
+    ''' principal's customer at its operational address. The new order is linked by StockOrderID
+    ''' and flagged NeedsReAllocationFlag, so the server's re-allocation queue reserves the stock.
+    ''' True when nothing was received into the cross-dock bin or an order already exists.
+    ''' </summary>
+    Public Shared Function CreateCrossDockCustomerOrder(typStockOrder As cls_StockOrder, typRePriceConsignment As IRepriceConsignment, typConnection As LANTAVIA.Interfaces.IConnectionVars) As Boolean
+        Try
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet("SELECT TOP 1 [ID] FROM [CustomerOrder] WHERE [StockOrderID] = " & typStockOrder.ID)
+            If typConnection.dbcConnector.DatasetIsEmpty(dtsDataset) <> TrueFalseErrorType.True Then Return (typConnection.dbcConnector.DatasetIsEmpty(dtsDataset) = TrueFalseErrorType.False)
+
+            Dim sSQL As String = "SELECT [StockOrderLine].[ProductID], [StockOrderLine].[ProductUOMID], MIN([StockOrderLine].[LineNumber]) AS [LineNumber], " &
+                                 " SUM([StockOrderBatchDetail].[QtyReceived]) AS [QtyReceived], SUM([StockOrderBatchDetail].[SOHQtyReceived]) AS [SOHQtyReceived] " &
+                                 " FROM [StockOrderBatchDetail] INNER JOIN [StockOrderLine] ON [StockOrderLine].[ID] = [StockOrderBatchDetail].[StockOrderLineID] " &
+                                 " INNER JOIN [WMS_Warehouse] ON [WMS_Warehouse].[ID] = " & typStockOrder.WarehouseID & " " &
+                                 " WHERE [StockOrderBatchDetail].[StockOrderID] = " & typStockOrder.ID & " AND [StockOrderBatchDetail].[QtyReceived] <> 0 " &
+                                 " AND [StockOrderBatchDetail].[BinLocationID] = [WMS_Warehouse].[CrossDockBinLocationID] " &
+                                 " GROUP BY [StockOrderLine].[ProductID], [StockOrderLine].[ProductUOMID] "
+            dtsDataset = typConnection.dbcConnector.GetDataSet(sSQL)
+            Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
+                Case TrueFalseErrorType.True
+                    Return True
+                Case TrueFalseErrorType.Error
+                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
+                    Return False
+            End Select
+
+            Dim typCustomerOrder As New cls_CustomerOrder
+            Dim typSourceOrder As cls_CustomerOrder = Nothing
+            If typStockOrder.CustomerOrderID > 0 Then typSourceOrder = clsCustomerOrder.GetCustomerOrder(typStockOrder.CustomerOrderID, typConnection, False)
+            With typCustomerOrder
+                If typSourceOrder IsNot Nothing AndAlso typSourceOrder.ID > 0 Then
+                    .CustomerID = typSourceOrder.CustomerID
+                    .DestinationID = typSourceOrder.DestinationID
+                    .DestinationAddressID = typSourceOrder.DestinationAddressID
+                    .DestinationAddress = typSourceOrder.DestinationAddress
+                    .DestinationName = typSourceOrder.DestinationName
+                    .DestinationContactName = typSourceOrder.DestinationContactName
+                    .DestinationTelephoneNo = typSourceOrder.DestinationTelephoneNo
+                    .DestinationManAddress = typSourceOrder.DestinationManAddress
+                    .CustomerReference = typSourceOrder.CustomerReference
+                    .DeliveryDate = typSourceOrder.DeliveryDate
+                Else
+                    If typStockOrder.Principal Is Nothing OrElse typStockOrder.Principal.ID <> typStockOrder.PrincipalID Then PopulateCustomer(typStockOrder, typConnection)
+                    Dim typCustomer As cls_Debtor = typStockOrder.Principal.Customer
+                    .CustomerID = typStockOrder.Principal.CustomerID
+                    .DestinationID = typStockOrder.Principal.CustomerID
+                    .DestinationAddressID = typCustomer.OperationalAddressID
+                    .DestinationAddress = typCustomer.OperationalAddress
+                    .DestinationName = typCustomer.DebtorName
+                    .DestinationContactName = typCustomer.OperationalContactPerson
+                    .CustomerReference = typStockOrder.CustomerReference
+                    .DeliveryDate = Today
+                End If
+                .PrincipalID = typStockOrder.PrincipalID
+                .WarehouseID = typStockOrder.WarehouseID
+                .StockOrderID = typStockOrder.ID
+                .Reference = typStockOrder.OrderNo & If(typStockOrder.BackOrderNo = "", "", "-" & typStockOrder.BackOrderNo)
+                .OrderDate = Today
+                .DateEntered = Now
+                .LastUpdated = Now
+                .EnteredByID = typConnection.chlHandler.UserID
+                .LastUserID = typConnection.chlHandler.UserID
+                .DeliveryRequired = YesNoType.Yes
+                .NeedsReAllocationFlag = YesNoType.Yes
+                .OperationalStatusID = clsCustomerOrderPhysicalStatusVariables.GetStatusID(eCustOrdPhysicalStatus.Entered, typConnection)
+                .FinancialStatusID = clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_FINANCIAL_STATUS", eCustOrdFinancialStatus.Entered, ReturnTypes.NumField1, False)
+                For Each row As DataRow In dtsDataset.Tables(0).Rows
+                    .CustomerOrderLines.Add(New cls_CustomerOrderLine With {
+                        .ProductID = CLng(row.Item("ProductID")), .ProductUOMID = CLng(row.Item("ProductUOMID")), .LineNumber = row.Item("LineNumber").ToString,
+                        .QtyOrdered = CDbl(row.Item("QtyReceived")), .SOHQuantity = CDbl(row.Item("SOHQtyReceived"))})
+                Next
+            End With
+
+            typCustomerOrder.DestinationAddressID = clsAddress.SaveAddress(typCustomerOrder.DestinationAddress, typConnection)
+            If typCustomerOrder.DestinationAddressID < 0 Then Return False
+            If Not typConnection.dbcConnector.ExecTransaction(clsCustomerOrder.GetSQL_Insert_CustomerOrder(typCustomerOrder, typConnection)) Then Return False
+            typCustomerOrder.ID = typConnection.dbcConnector.Identity
+            typCustomerOrder.OrderNo = clsCommonFunctions.GenerateNumber_InAdvance(clsAutoNumber.CustomerOrder, typConnection)
+            If Not typConnection.dbcConnector.ExecTransaction("UPDATE [CustomerOrder] SET [OrderNo] = @OrderNo WHERE [ID] = @ID",
+                                                              New Hashtable From {{"@OrderNo", typCustomerOrder.OrderNo}, {"@ID", typCustomerOrder.ID}}) Then Return False
+            Return clsCustomerOrderLine.SaveCustomerOrderLines(typCustomerOrder, typConnection)
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' Cancels the order: both statuses become Cancelled (STOCK_ORDER_STATUS / STOCK_ORDER_FIN_STATUS).
+    ''' With bCheckNotReceipted an order with any quantity received is refused; with bAuditLog the
+    ''' change is written to the audit log. Runs in the caller's transaction when bWithinTxn.
+    ''' </summary>
+    Public Shared Function CancelStockOrder(lStockOrderID As Long, typConnection As LANTAVIA.Interfaces.IConnectionVars, Optional bWithinTxn As Boolean = False,
+                                            Optional bCheckNotReceipted As Boolean = False, Optional bAuditLog As Boolean = False) As Boolean
+        Dim bOK As Boolean = False
+        Try
+            Dim htParameters As New Hashtable From {{"@ID", lStockOrderID}}
+            If bCheckNotReceipted Then
+                Dim dtsReceived As DataSet = typConnection.dbcConnector.GetDataSet("SELECT TOP 1 [ID] FROM [StockOrderLine] WHERE [StockOrderID] = " & lStockOrderID & " AND [QtyReceived] <> 0")
+                If typConnection.dbcConnector.DatasetIsEmpty(dtsReceived) <> TrueFalseErrorType.True Then Return False
+            End If
+            If _lCancelledOpStatusID = 0 Then _lCancelledOpStatusID = clsParamVar.GetID(typConnection, "STOCK_ORDER_STATUS", eStockOrderStatus.Cancelled, ReturnTypes.ID, False)
+            If _lCancelledFinStatusID = 0 Then _lCancelledFinStatusID = clsParamVar.GetID(typConnection, "STOCK_ORDER_FIN_STATUS", eStockOrderFinStatus.Cancelled, ReturnTypes.ID, False)
+            htParameters("@StatusID") = _lCancelledOpStatusID
+            htParameters("@FinancialStatusID") = _lCancelledFinStatusID
+            If Not bWithinTxn Then typConnection.dbcConnector.BeginTransaction()
+            bOK = typConnection.dbcConnector.ExecTransaction("UPDATE [StockOrder] SET [StatusID] = @StatusID, [FinancialStatusID] = @FinancialStatusID, [LastUpdated] = GETDATE() WHERE [ID] = @ID", htParameters)
+            If Not bWithinTxn Then
+                If bOK Then bOK = typConnection.dbcConnector.CommitTransaction()
+                If Not bOK Then typConnection.dbcConnector.RollbackTransaction()
+            End If
+            If bOK AndAlso bAuditLog Then
+                clsAuditLog.AuditLog(ENumAuditLog_SourceName.clsStockOrder, EnumAuditLog_Action.Update_StockOrder, lStockOrderID, "Cancelled", typConnection, True)
+            End If
+        Catch ex As Exception
+            If Not bWithinTxn Then typConnection.dbcConnector.RollbackTransaction()
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+            bOK = False
+        End Try
+        Return bOK
+    End Function
+
 #Region " Update "
 
     ''' <summary>

@@ -967,4 +967,37 @@ Partial Public Class clsTMS_Manifest
     End Function
 
 
+    ''' <summary>
+    ''' A consignment number was scanned: one scan record per item line of the consignment is
+    ''' recorded in its place (same scan details, the item's barcode), and the current planning
+    ''' records of those items (of the consignment itself when it has no items) are returned.
+    ''' </summary>
+    Private Shared Function GenerateBarcodeRecordsFromConsignmentScan(ByVal lConsignmentID As Long, ByVal typBSL As cls_BarcodeScanLog, ByVal typConnection As IConnectionVars) As List(Of Long)
+        Dim lstPlanningIDs As New List(Of Long)
+        Try
+            Dim lstItems As List(Of cls_TMS_CNItemLine) = clsCNItemLine.GetTMS_CNItemLineList(" WHERE [ConsignmentLineID] IN (SELECT [ID] FROM [TMS_ConsignmentLine] WHERE [ConsignmentID] = " & lConsignmentID & ")", typConnection)
+            Dim lstBarcodes As New List(Of String)
+            If lstItems.Count = 0 Then
+                lstBarcodes.Add(typBSL.Barcode)
+            Else
+                For Each typItem As cls_TMS_CNItemLine In lstItems
+                    Dim typItemScan As New cls_BarcodeScanLog With {.Barcode = typItem.Barcode, .ScanDate = typBSL.ScanDate, .UserID = typBSL.UserID, .WarehouseID = typBSL.WarehouseID,
+                                                                    .DepotID = typBSL.DepotID, .ManifestID = typBSL.ManifestID, .ScanActionID = typBSL.ScanActionID,
+                                                                    .ManifestQueueID = typBSL.ManifestQueueID, .DepotDockLocationID = typBSL.DepotDockLocationID,
+                                                                    .ScanQuantity = 1, .CNItemLineID = typItem.ID, .IsDraft = typBSL.IsDraft, .TransportPackageID = typBSL.TransportPackageID}
+                    clsBarcodeScanLog.InsertBarcodeScanLog(typItemScan, typConnection)
+                    lstBarcodes.Add(typItem.Barcode)
+                Next
+            End If
+            For Each sBarcode As String In lstBarcodes
+                Dim drwPlanning As DataRow = GetCurrentPlanningRecordDataRow(sBarcode, typBSL.DepotID, typConnection, True, True)
+                If drwPlanning IsNot Nothing Then lstPlanningIDs.Add(CLng(drwPlanning("CurrentPlanningID")))
+            Next
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return lstPlanningIDs
+    End Function
+
+
 End Class

@@ -139,7 +139,7 @@ Partial Public Class clsTransportPricingCommon
                     End If
                     ' The dangerous-goods check compares the freight type's parameter value, not
                     ' its ID.
-                    If CInt(Val(clsParamVar.GetValue(typConnection, "FREIGHT_TYPE", ReturnTypes.ID, .FreightTypeID, ReturnTypes.NumField1, False, False))) = PricingParameters.FREIGHT_TYPE.Dangerous_Goods Then
+                    If CInt(Val(clsParamVar.GetValue(typConnection, "FREIGHT_TYPE", ReturnTypes.ID, .FreightTypeID, ReturnTypes.NumField1, False, False))) = eFreightType.Dangerous_Goods Then
                         .CommodityDetailDesc.AppendLine(String.Format("Dangerous Goods"))
                     End If
                 End If

@@ -148,6 +148,8 @@ Partial Public Class frmPricing
         ' Nothing throws NullReferenceException before InitialiseConnectionVar is entered.
         _typConnection = clsCommonFunctions.InitialiseConnectionVar(chlHandler, chlHandler.DatabaseObject, chlHandler.MultiLingualObject, prmParamObject)
 
+        ' The designer's property settings raise change events; the form's handlers wait for Load.
+        _bIsLoading = True
         ' This call is required by the Windows Form Designer.
         InitializeComponent()
 
@@ -437,7 +439,8 @@ Partial Public Class frmPricing
 
             For iLine As Integer = 1 To 12
                 Dim typTable As cls_PricingTable = Nothing
-                If typCodeVars IsNot Nothing Then typTable = typCodeVars.CodeTablesList.FirstOrDefault(Function(x) x.PricingTableLineNumber = iLine)
+                Dim iSlot As Integer = iLine
+                If typCodeVars IsNot Nothing Then typTable = typCodeVars.CodeTablesList.FirstOrDefault(Function(x) x.PricingTableLineNumber = iSlot)
                 Dim txtTable As LANTAVIA_DX_Textbox_Advanced = PricingTableBox(iLine)
                 Dim bVisible As Boolean = typTable IsNot Nothing
                 SlotControl("lblPricingTable_", iLine).Visible = bVisible

@@ -30,6 +30,8 @@ Partial Public Class frmPromotionPrice
 
 		_typConnection = typConnection
 
+		' The designer's property settings raise change events; the handlers wait for the form set-up.
+		_bIsLoading = True
 		' This call is required by the Windows Form Designer.
 		InitializeComponent()
 
@@ -1472,8 +1474,10 @@ Partial Public Class frmPromotionPrice
 				' Held while browsing, so the cells the lookup writes do not start a second one.
 				_bIsLoading = True
 				e.Handled = True
-				Select Case gdvView.FocusedColumn.FieldName
-					Case "CustomerCode", "CustomerGroupCode", "DeliveryRunCode"
+				Select Case True
+					Case grdGrid Is grdCustExclusions And gdvView.FocusedColumn.FieldName = "CustomerGroupCode" : LoadCustExclCustomerGroupDets(True)
+					Case grdGrid Is grdCustExclusions And gdvView.FocusedColumn.FieldName = "DeliveryRunCode" : LoadCustExclDeliveryRunDets(True)
+					Case gdvView.FocusedColumn.FieldName = "CustomerCode", gdvView.FocusedColumn.FieldName = "CustomerGroupCode", gdvView.FocusedColumn.FieldName = "DeliveryRunCode"
 						CustomerLineCode_ValueChanged(grdGrid, gdvView, gdvView.FocusedColumn.FieldName, True)
 				End Select
 				_bIsLoading = False

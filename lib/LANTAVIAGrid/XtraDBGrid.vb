@@ -290,6 +290,12 @@ Public Class XtraDBGrid
 
     ''' <summary>SQL_Statement with its markers replaced, filtered by the QueryObject's condition and ordered.</summary>
     Public Function GetQuery() As String
+        ' The QueryObject goes first: it may fill SQL variables (such as %GenerateWhere%) itself
+        Dim sWhere As String = ""
+        Dim qryObject As iQueryGeneration = TryCast(QueryObject, iQueryGeneration)
+        If qryObject IsNot Nothing Then sWhere = If(qryObject.Generate_Where(), "").Trim
+        If sWhere.StartsWith("WHERE ", StringComparison.OrdinalIgnoreCase) Then sWhere = sWhere.Substring(6)
+
         Dim sSQL As String = SQL_Statement
         For Each kvpVariable As KeyValuePair(Of String, String) In _dicSQLVariables
             sSQL = ReplaceText(sSQL, kvpVariable.Key, If(kvpVariable.Value, ""))
@@ -297,10 +303,6 @@ Public Class XtraDBGrid
         ' Markers without a value are left out
         sSQL = System.Text.RegularExpressions.Regex.Replace(sSQL, "%[A-Za-z_][A-Za-z0-9_]*%", "")
 
-        Dim sWhere As String = ""
-        Dim qryObject As iQueryGeneration = TryCast(QueryObject, iQueryGeneration)
-        If qryObject IsNot Nothing Then sWhere = If(qryObject.Generate_Where(), "").Trim
-        If sWhere.StartsWith("WHERE ", StringComparison.OrdinalIgnoreCase) Then sWhere = sWhere.Substring(6)
         If sWhere <> "" Then sSQL = "SELECT * FROM (" & sSQL & ") AS [GridRows] WHERE " & sWhere
         If Order_By <> "" Then sSQL &= " ORDER BY " & Order_By
         Return sSQL

@@ -122,18 +122,16 @@ Public Class StandInConnection
 
     Private Sub LoadFunctions()
         Functions.Clear()
-        Using cmdRead As New SqliteCommand("SELECT [Name], [Parameters], [Body] FROM [StandIn_Function] WHERE EXISTS (SELECT 1 FROM sqlite_master WHERE [name] = 'StandIn_Function')", _conInner)
-            Try
-                Using rdrFunctions As SqliteDataReader = cmdRead.ExecuteReader()
-                    Do While rdrFunctions.Read()
-                        Dim fncRead As New SqlRewrites.ScalarFunction With {.Body = rdrFunctions.GetString(2)}
-                        fncRead.Parameters.AddRange(rdrFunctions.GetString(1).Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries))
-                        Functions(rdrFunctions.GetString(0)) = fncRead
-                    Loop
-                End Using
-            Catch ex As SqliteException
-                ' A database without functions has no StandIn_Function table.
-            End Try
+        Using cmdRead As New SqliteCommand("SELECT COUNT(*) FROM sqlite_master WHERE [name] = 'StandIn_Function'", _conInner)
+            If Convert.ToInt64(cmdRead.ExecuteScalar()) = 0 Then Exit Sub
+            cmdRead.CommandText = "SELECT [Name], [Parameters], [Body] FROM [StandIn_Function]"
+            Using rdrFunctions As SqliteDataReader = cmdRead.ExecuteReader()
+                Do While rdrFunctions.Read()
+                    Dim fncRead As New SqlRewrites.ScalarFunction With {.Body = rdrFunctions.GetString(2)}
+                    fncRead.Parameters.AddRange(rdrFunctions.GetString(1).Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries))
+                    Functions(rdrFunctions.GetString(0)) = fncRead
+                Loop
+            End Using
         End Using
     End Sub
 
