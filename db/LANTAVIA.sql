@@ -1,5 +1,7 @@
--- LANTAVIA: the tables the jobs read and write, in plain T-SQL, with the seed rows a new database
--- needs to start (language 1 and its formats, the first administrator).
+-- LANTAVIA: the tables the jobs read and write, in plain T-SQL (names and types as the code's SQL
+-- and entity classes use them), two scalar functions, and the seed rows a new database needs to
+-- start (language 1 and its formats, the first administrator, the Yes/No and record lock
+-- parameters, the grid configurations of the screens the jobs open).
 -- On SQL Server run it in a new database; runs here build <catalog>.sqlite from it through the
 -- SQL Server stand-in (stubs/SqlServerStandIn).
 

@@ -56,7 +56,7 @@ Public Class clsPackage
 
     ''' <summary>
     ''' Saves each package of a document (lDocumentID of type eDocType: the one its lines came from)
-    ''' with its lines ([WMS_PackageLine]); new packages and lines take their new IDs. In the open
+    ''' with its lines ([WMS_PackageLine], written afresh); new packages take their new IDs. In the open
     ''' transaction when bWithinTxn, else in one of its own. False on the first failure.
     ''' </summary>
     Public Shared Function SavePackages(ByVal lstPackages As List(Of cls_WMS_Package), ByVal lDocumentID As Long, ByVal eDocType As ePackageDocType,
@@ -68,6 +68,9 @@ Public Class clsPackage
                 bOK = UpdateWMS_Package(typPackage, True, typConnection, dteMovementDate)
                 If Not bOK Then Exit For
                 If typPackage.PackageLines Is Nothing Then Continue For
+                ' The package's lines are written afresh: the lines have no IDs of their own.
+                bOK = typConnection.dbcConnector.ExecTransaction("DELETE FROM [WMS_PackageLine] WHERE [PackageID] = @PackageID", New Hashtable From {{"@PackageID", typPackage.ID}})
+                If Not bOK Then Exit For
                 For Each typLine As cls_WMS_PackageLine In typPackage.PackageLines
                     typLine.PackageID = typPackage.ID
                     Dim htParameters As New Hashtable From {
@@ -75,15 +78,8 @@ Public Class clsPackage
                         {"@Quantity", typLine.Quantity}, {"@GradeID", typLine.GradeID}, {"@ChildPackageID", typLine.ChildPackageID},
                         {"@UseByDate", If(typLine.UseByDate = Date.MinValue, CObj(DBNull.Value), typLine.UseByDate)},
                         {"@MfgDate", If(typLine.MfgDate = Date.MinValue, CObj(DBNull.Value), typLine.MfgDate)}}
-                    If typLine.ID > 0 Then
-                        htParameters("@ID") = typLine.ID
-                        bOK = typConnection.dbcConnector.ExecTransaction("UPDATE [WMS_PackageLine] SET [PackageID] = @PackageID, [ProductID] = @ProductID, [SerialBatch] = @SerialBatch, " &
-                                                                         " [Quantity] = @Quantity, [GradeID] = @GradeID, [ChildPackageID] = @ChildPackageID, [UseByDate] = @UseByDate, [MfgDate] = @MfgDate WHERE [ID] = @ID", htParameters)
-                    Else
-                        bOK = typConnection.dbcConnector.ExecTransaction("INSERT INTO [WMS_PackageLine] ([PackageID], [ProductID], [SerialBatch], [Quantity], [GradeID], [ChildPackageID], [UseByDate], [MfgDate]) " &
-                                                                         " VALUES (@PackageID, @ProductID, @SerialBatch, @Quantity, @GradeID, @ChildPackageID, @UseByDate, @MfgDate)", htParameters)
-                        If bOK Then typLine.ID = typConnection.dbcConnector.Identity
-                    End If
+                    bOK = typConnection.dbcConnector.ExecTransaction("INSERT INTO [WMS_PackageLine] ([PackageID], [ProductID], [SerialBatch], [Quantity], [GradeID], [ChildPackageID], [UseByDate], [MfgDate]) " &
+                                                                     " VALUES (@PackageID, @ProductID, @SerialBatch, @Quantity, @GradeID, @ChildPackageID, @UseByDate, @MfgDate)", htParameters)
                     If Not bOK Then Exit For
                     typLine.OrigQuantity = typLine.Quantity
                 Next

@@ -358,9 +358,9 @@ Partial Public Class frmPricing
     Private Sub txtMaximumQtyType_ID_Changed(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtMaximumQtyType.ID_Changed
         Try
             ' Only a limited or capped type takes a quantity.
-            txtMaximumQty.Visible = txtMaximumQtyType.Visible And MaximumQtyType() <> enumMaximumValueType.Infinite
-            lblMaximumValue.Visible = txtMaximumQty.Visible
-            If Not txtMaximumQty.Visible Then txtMaximumQty.Text = ""
+            txtMaximumQty.Visible = UsesMaximumQty()
+            lblMaximumValue.Visible = UsesMaximumQty()
+            If Not UsesMaximumQty() Then txtMaximumQty.Text = ""
         Catch ex As Exception
             _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
@@ -400,6 +400,36 @@ Partial Public Class frmPricing
 
 #Region "Load, Clear and Save"
 
+    ''' <summary>
+    ''' The pricing code on screen (Nothing when none). What it uses is read from here, not from
+    ''' the controls' Visible, which is False for every control until the form is shown.
+    ''' </summary>
+    Private _typPricingCodeVars As clsNewPricingCodeVariables
+
+    Private Function SlotUsed(ByVal iLine As Integer) As Boolean
+        Return _typPricingCodeVars IsNot Nothing AndAlso _typPricingCodeVars.CodeTablesList.Any(Function(x) x.PricingTableLineNumber = iLine)
+    End Function
+
+    Private Function UsesQtyBreak() As Boolean
+        Return _typPricingCodeVars IsNot Nothing AndAlso _typPricingCodeVars.IsQuantityBreak
+    End Function
+
+    Private Function UsesMinimumValue() As Boolean
+        Return _typPricingCodeVars Is Nothing OrElse Not _typPricingCodeVars.IsHideMinimumValue
+    End Function
+
+    Private Function UsesMaximumQtyType() As Boolean
+        Return _typPricingCodeVars IsNot Nothing AndAlso Not _typPricingCodeVars.IsHideMaximumQty
+    End Function
+
+    Private Function UsesMaximumQty() As Boolean
+        Return UsesMaximumQtyType() AndAlso MaximumQtyType() <> enumMaximumValueType.Infinite
+    End Function
+
+    Private Function UsesEndDate() As Boolean
+        Return _typPricingCodeVars IsNot Nothing AndAlso _typPricingCodeVars.IsUseEndDate
+    End Function
+
     Private Function PricingTableBox(ByVal iLine As Integer) As LANTAVIA_DX_Textbox_Advanced
         Return CType(SlotControl("txtPricingTable_", iLine), LANTAVIA_DX_Textbox_Advanced)
     End Function
@@ -424,13 +454,13 @@ Partial Public Class frmPricing
     ''' </summary>
     Private Sub LoadPricingCode(ByVal lPricingCodeID As Long, ByVal bKeepTables As Boolean)
         Try
-            Dim typCodeVars As clsNewPricingCodeVariables = Nothing
+            _typPricingCodeVars = Nothing
             _lPricingCodeID = lPricingCodeID
             _iProductFieldNum = 0
             _iUOMFieldNum = 0
             If lPricingCodeID > 0 Then
-                typCodeVars = New clsNewPricingCodeVariables(lPricingCodeID, _typConnection)
-                _typPricing.PricingCodeInfo = typCodeVars.prmPricingCode
+                _typPricingCodeVars = New clsNewPricingCodeVariables(lPricingCodeID, _typConnection)
+                _typPricing.PricingCodeInfo = _typPricingCodeVars.prmPricingCode
             Else
                 _typPricing.PricingCodeInfo = New cls_Param
             End If
@@ -440,7 +470,7 @@ Partial Public Class frmPricing
             For iLine As Integer = 1 To 12
                 Dim typTable As cls_PricingTable = Nothing
                 Dim iSlot As Integer = iLine
-                If typCodeVars IsNot Nothing Then typTable = typCodeVars.CodeTablesList.FirstOrDefault(Function(x) x.PricingTableLineNumber = iSlot)
+                If _typPricingCodeVars IsNot Nothing Then typTable = _typPricingCodeVars.CodeTablesList.FirstOrDefault(Function(x) x.PricingTableLineNumber = iSlot)
                 Dim txtTable As LANTAVIA_DX_Textbox_Advanced = PricingTableBox(iLine)
                 Dim bVisible As Boolean = typTable IsNot Nothing
                 SlotControl("lblPricingTable_", iLine).Visible = bVisible
@@ -478,22 +508,18 @@ Partial Public Class frmPricing
                 End With
             End If
 
-            Dim bQtyBreak As Boolean = typCodeVars IsNot Nothing AndAlso typCodeVars.IsQuantityBreak
-            lblQtyBreak.Visible = bQtyBreak
-            grdQtyBreak.Visible = bQtyBreak
-            Dim bMinimum As Boolean = typCodeVars Is Nothing OrElse Not typCodeVars.IsHideMinimumValue
-            lblMinimumValue.Visible = bMinimum
-            txtMinimumValue.Visible = bMinimum
-            Dim bMaximum As Boolean = typCodeVars IsNot Nothing AndAlso Not typCodeVars.IsHideMaximumQty
-            lblMaximumQtyType.Visible = bMaximum
-            txtMaximumQtyType.Visible = bMaximum
-            btnBrowseMaximumQtyType.Visible = bMaximum
-            txtMaximumQty.Visible = bMaximum And MaximumQtyType() <> enumMaximumValueType.Infinite
-            lblMaximumValue.Visible = txtMaximumQty.Visible
-            Dim bEndDate As Boolean = typCodeVars IsNot Nothing AndAlso typCodeVars.IsUseEndDate
-            lblEndDate.Visible = bEndDate
-            dtpEndDate.Visible = bEndDate
-            chkRetainEndDate.Visible = bEndDate
+            lblQtyBreak.Visible = UsesQtyBreak()
+            grdQtyBreak.Visible = UsesQtyBreak()
+            lblMinimumValue.Visible = UsesMinimumValue()
+            txtMinimumValue.Visible = UsesMinimumValue()
+            lblMaximumQtyType.Visible = UsesMaximumQtyType()
+            txtMaximumQtyType.Visible = UsesMaximumQtyType()
+            btnBrowseMaximumQtyType.Visible = UsesMaximumQtyType()
+            txtMaximumQty.Visible = UsesMaximumQty()
+            lblMaximumValue.Visible = UsesMaximumQty()
+            lblEndDate.Visible = UsesEndDate()
+            dtpEndDate.Visible = UsesEndDate()
+            chkRetainEndDate.Visible = UsesEndDate()
         Catch ex As Exception
             _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
@@ -508,7 +534,7 @@ Partial Public Class frmPricing
             txtPricingCode.PopulateDetails(_typPricingHeader.PricingCodeID)
             LoadPricingCode(_typPricingHeader.PricingCodeID, True)
             For iLine As Integer = 1 To 12
-                If PricingTableBox(iLine).Visible Then PricingTableBox(iLine).PopulateDetails(CLng(CallByName(_typPricingHeader, "PricingTableID_" & iLine, CallType.Get)))
+                If SlotUsed(iLine) Then PricingTableBox(iLine).PopulateDetails(CLng(CallByName(_typPricingHeader, "PricingTableID_" & iLine, CallType.Get)))
             Next
             dtpEffectiveDate.Value = _typPricingHeader.PricingEffectiveDate.EffectiveDate.Date
             _bIsLoading = False
@@ -546,7 +572,7 @@ Partial Public Class frmPricing
     Private Sub AssignTablesToHeader()
         _typPricingHeader.PricingCodeID = _lPricingCodeID
         For iLine As Integer = 1 To 12
-            CallByName(_typPricingHeader, "PricingTableID_" & iLine, CallType.Let, If(PricingTableBox(iLine).Visible, PricingTableBox(iLine).ID, 0))
+            CallByName(_typPricingHeader, "PricingTableID_" & iLine, CallType.Let, If(SlotUsed(iLine), PricingTableBox(iLine).ID, 0))
         Next
     End Sub
 
@@ -555,9 +581,9 @@ Partial Public Class frmPricing
         Try
             _bIsLoading = True
             With _typPricingHeader.PricingEffectiveDate
-                ' An end date 100 years ahead is the open end the save gives, not one entered.
+                ' The save ends an open range 100 years ahead; such an end date was not entered.
                 _dteOrgEffectiveDate = .EffectiveDate
-                _dteOrgEndDate = If(.ID > 0 And .EndDate.Year < Now.Year + 100, .EndDate, Date.MinValue)
+                _dteOrgEndDate = If(.ID > 0 And .EndDate < Today.AddYears(50), .EndDate, Date.MinValue)
                 dtpEffectiveDate.Value = .EffectiveDate.Date
                 dtpEndDate.Checked = (_dteOrgEndDate <> Date.MinValue)
                 If dtpEndDate.Checked Then dtpEndDate.Value = _dteOrgEndDate Else dtpEndDate.EditValue = Nothing
@@ -573,9 +599,9 @@ Partial Public Class frmPricing
                 txtClaimAmount.Text = If(.SupplierID > 0, .ClaimAmount.ToString, "")
                 Dim typMaxType As cls_Param = clsParamVar.GetClass(_typConnection, "PRICING_MAX_VALUE_TYPE", ReturnTypes.NumField1, CInt(.MaximumQtyTypeEnum), False)
                 txtMaximumQtyType.PopulateDetails(If(typMaxType Is Nothing OrElse .ID = 0, -1, typMaxType.ID))
-                txtMaximumQty.Visible = txtMaximumQtyType.Visible And MaximumQtyType() <> enumMaximumValueType.Infinite
-                lblMaximumValue.Visible = txtMaximumQty.Visible
-                txtMaximumQty.Text = If(txtMaximumQty.Visible, .MaximumQty.ToString, "")
+                txtMaximumQty.Visible = UsesMaximumQty()
+                lblMaximumValue.Visible = UsesMaximumQty()
+                txtMaximumQty.Text = If(UsesMaximumQty(), .MaximumQty.ToString, "")
 
                 Dim dtbBreaks As New DataTable("Table")
                 dtbBreaks.Columns.Add("QtyFrom", GetType(Decimal))
@@ -591,7 +617,8 @@ Partial Public Class frmPricing
             End With
             lblLastUpdatedDate.Text = If(_typPricingHeader.ID > 0, _typConnection.mlpProcessor.FormatDate(_typPricingHeader.LastUpdated, "DATE_AndTime"), "")
             clsPricingAuditLog.RefreshGridData(_typConnection, grdPricingAuditLog, _typPricingHeader.ID, True)
-            lblPricingAuditLog.Visible = grdPricingAuditLog.Visible
+            ' The grid's own rule (RefreshGridData): shown when it has rows and the user may see them.
+            lblPricingAuditLog.Visible = grdPricingAuditLog.Rows_Count > 0 And _typConnection.chlHandler.SecurityObject.Permission("mnuPricingChangeLog")
         Catch ex As Exception
             _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
@@ -663,21 +690,21 @@ Partial Public Class frmPricing
             End If
             For iLine As Integer = 1 To 12
                 With PricingTableBox(iLine)
-                    If .Visible And .ID <= 0 And Not CBool(If(.Tag, False)) Then
+                    If SlotUsed(iLine) And .ID <= 0 And Not CBool(If(.Tag, False)) Then
                         _typConnection.chlHandler.MLMsg_Handler("stdEmptyInvalid", MsgBoxStyle.Exclamation, SlotControl("lblPricingTable_", iLine).Text)
                         Return False
                     End If
                 End With
             Next
-            For Each lblValue As LANTAVIA_DX_Label In {lblFixedValue, lblMinimumValue, lblClaimAmount}
-                ' Each value box is named as its label: lblFixedValue and txtFixedValue.
-                Dim txtValue As Control = Me.Controls.Find("txt" & lblValue.Name.Substring(3), True)(0)
-                If txtValue.Visible And txtValue.Text.Trim <> "" And Not IsNumeric(txtValue.Text) Then
+            For Each lblValue As LANTAVIA_DX_Label In {lblFixedValue, lblMinimumValue, lblClaimAmount, lblMaximumValue}
+                ' Each value box is named as its label (lblFixedValue, txtFixedValue), but for the maximum.
+                Dim txtValue As Control = If(lblValue Is lblMaximumValue, txtMaximumQty, Me.Controls.Find("txt" & lblValue.Name.Substring(3), True)(0))
+                If txtValue.Text.Trim <> "" And Not IsNumeric(txtValue.Text) Then
                     _typConnection.chlHandler.MLMsg_Handler("stdNumberInvalid", MsgBoxStyle.Exclamation, lblValue.Text)
                     Return False
                 End If
             Next
-            If dtpEndDate.Visible And dtpEndDate.Checked AndAlso dtpEndDate.Value.Date < dtpEffectiveDate.Value.Date Then
+            If UsesEndDate() And dtpEndDate.Checked AndAlso dtpEndDate.Value.Date < dtpEffectiveDate.Value.Date Then
                 _typConnection.chlHandler.MLMsg_Handler("stdInvalidRange", MsgBoxStyle.Exclamation, lblEndDate.Text)
                 Return False
             End If
@@ -701,20 +728,20 @@ Partial Public Class frmPricing
                 If bAsNew Then .ID = 0
                 .PricingHeaderID = _typPricingHeader.ID
                 .EffectiveDate = dtpEffectiveDate.Value.Date
-                ._UseEndDate = dtpEndDate.Visible And dtpEndDate.Checked
+                ._UseEndDate = UsesEndDate() And dtpEndDate.Checked
                 .EndDate = If(._UseEndDate, dtpEndDate.Value.Date, Nothing)
                 .ReviewDate = If(dtpReviewDate.Checked, dtpReviewDate.Value.Date, Nothing)
                 .FixedValue = Val(txtFixedValue.Text)
-                .MinimumValue = If(txtMinimumValue.Visible, Val(txtMinimumValue.Text), 0)
+                .MinimumValue = If(UsesMinimumValue(), Val(txtMinimumValue.Text), 0)
                 .Active = If(chkActive.Checked, YesNoType.Yes, YesNoType.No)
                 .Notes = txtNotes.Text
                 .Comments = txtComments.Text
                 .SupplierID = If(chkSupplierInit.Checked, txtSupplier.ID, 0)
                 .ClaimAmount = If(chkSupplierInit.Checked, CDec(Val(txtClaimAmount.Text)), 0)
-                .MaximumQtyTypeEnum = If(txtMaximumQtyType.Visible, MaximumQtyType(), enumMaximumValueType.Infinite)
-                .MaximumQty = If(txtMaximumQty.Visible, CDec(Val(txtMaximumQty.Text)), 0)
+                .MaximumQtyTypeEnum = If(UsesMaximumQtyType(), MaximumQtyType(), enumMaximumValueType.Infinite)
+                .MaximumQty = If(UsesMaximumQty(), CDec(Val(txtMaximumQty.Text)), 0)
                 .QuantityBreak.Clear()
-                If grdQtyBreak.Visible Then
+                If UsesQtyBreak() Then
                     For Each drvBreak As DataRowView In CType(grdQtyBreak.DataSource, DataView)
                         If IsDBNull(drvBreak(_iColQty)) Then Continue For
                         Dim typBreak As New cls_PricingQuantityBreak

@@ -679,6 +679,11 @@ Partial Public Class frmPromotionPrice
 	''' </summary>
 	Private _lSalesUOMID As Long
 	Private _lSupplyAltUOMID As Long
+	''' <summary>
+	''' Sales promotions name customers, purchase promotions creditors. Kept here because a
+	''' control's Visible reads False while its tab page or the form is not shown.
+	''' </summary>
+	Private _ePriceType As LANTAVIA.Enums.ePromotionPriceType = LANTAVIA.Enums.ePromotionPriceType.SalesOrder
 
 	''' <summary>
 	''' Gives the lookups their handler and business classes, and starts an empty promotion.
@@ -693,6 +698,7 @@ Partial Public Class frmPromotionPrice
 			Next
 			txtCode.DetailsObject = New clsPromotionPrice
 			txtCustomer.DetailsObject = New clsDebtor
+			txtWarehouse.DetailsObject = New clsWarehouse
 			txtCreditor.DetailsObject = New clsCreditor
 			txtSupplier.DetailsObject = New clsCreditor
 			txtProduct.DetailsObject = New clsProduct
@@ -834,8 +840,9 @@ Partial Public Class frmPromotionPrice
 				lblLastUpdatedDate.Text = If(.ID > 0, _typConnection.mlpProcessor.FormatDate(.LastUpdated, "DATE_AndTime"), "")
 
 				' Customer or, for a purchase promotion, creditor
-				pnlCreditorSelection.Visible = (.PriceType = LANTAVIA.Enums.ePromotionPriceType.PurchaseOrder)
-				pnlCustomerSelection.Visible = Not pnlCreditorSelection.Visible
+				_ePriceType = .PriceType
+				pnlCreditorSelection.Visible = (_ePriceType = LANTAVIA.Enums.ePromotionPriceType.PurchaseOrder)
+				pnlCustomerSelection.Visible = (_ePriceType = LANTAVIA.Enums.ePromotionPriceType.SalesOrder)
 				clsCommonFunctions.SetRadioButtonValue(rdoMultiCustomer, .MultipleCustomersFlag = LANTAVIA.Enums.YesNoType.Yes, _typConnection)
 				clsCommonFunctions.SetRadioButtonValue(rdoCustomerGroup, .CustomerGroupID > 0, _typConnection)
 				clsCommonFunctions.SetRadioButtonValue(rdoCustomer, .CustomerGroupID = 0 And .MultipleCustomersFlag <> LANTAVIA.Enums.YesNoType.Yes, _typConnection)
@@ -938,7 +945,7 @@ Partial Public Class frmPromotionPrice
 		Try
 			txtCode.PopulateDetails(-1)
 			txtCode.Text = ""
-			ShowPromotionPrice(New LANTAVIA.Entities.cls_PromotionPrice With {.PriceType = If(pnlCreditorSelection.Visible, LANTAVIA.Enums.ePromotionPriceType.PurchaseOrder, LANTAVIA.Enums.ePromotionPriceType.SalesOrder)})
+			ShowPromotionPrice(New LANTAVIA.Entities.cls_PromotionPrice With {.PriceType = _ePriceType})
 			tabDetails.SelectedTabPage = tabQualifying
 		Catch ex As Exception
 			_typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
@@ -990,8 +997,8 @@ Partial Public Class frmPromotionPrice
 			.EffectiveDate = dtpEffectiveDate.Value.Date
 			.EndDate = dtpEndDate.Value.Date
 			.Active = YesNo(chkActive.Checked)
-			.PriceType = If(pnlCreditorSelection.Visible, LANTAVIA.Enums.ePromotionPriceType.PurchaseOrder, LANTAVIA.Enums.ePromotionPriceType.SalesOrder)
-			If pnlCustomerSelection.Visible Then
+			.PriceType = _ePriceType
+			If _ePriceType = LANTAVIA.Enums.ePromotionPriceType.SalesOrder Then
 				.CustomerID = If(rdoCustomer.Checked, txtCustomer.ID, 0)
 				.CustomerGroupID = If(rdoCustomerGroup.Checked, txtCustomerGroup.ID, 0)
 				.MultipleCustomersFlag = YesNo(rdoMultiCustomer.Checked)
@@ -1048,14 +1055,14 @@ Partial Public Class frmPromotionPrice
 					End If
 				Next
 			End If
-			If rdoMultiCustomer.Checked And pnlCustomerSelection.Visible Then
+			If rdoMultiCustomer.Checked And _ePriceType = LANTAVIA.Enums.ePromotionPriceType.SalesOrder Then
 				For Each drvLine As DataRowView In CType(grdCustomers.DataSource, DataView)
 					If Val(drvLine("CustomerID").ToString) > 0 Or Val(drvLine("CustomerGroupID").ToString) > 0 Or Val(drvLine("DeliveryRunID").ToString) > 0 Then
 						.Customers.Add(New LANTAVIA.Entities.cls_PromotionPriceCustomer With {.CustomerID = CLng(drvLine("CustomerID")), .CustomerGroupID = CLng(drvLine("CustomerGroupID")), .DeliveryRunID = CLng(drvLine("DeliveryRunID"))})
 					End If
 				Next
 			End If
-			If grpCustExclusions.Visible Then
+			If Not rdoCustomer.Checked And _ePriceType = LANTAVIA.Enums.ePromotionPriceType.SalesOrder Then
 				For Each drvLine As DataRowView In CType(grdCustExclusions.DataSource, DataView)
 					If Val(drvLine("CustomerID").ToString) > 0 Or Val(drvLine("CustomerGroupID").ToString) > 0 Or Val(drvLine("DeliveryRunID").ToString) > 0 Then
 						.CustExclusions.Add(New LANTAVIA.Entities.cls_PromotionPriceCustExclusion With {.CustomerID = CLng(drvLine("CustomerID")), .CustomerGroupID = CLng(drvLine("CustomerGroupID")), .DeliveryRunID = CLng(drvLine("DeliveryRunID"))})
@@ -1209,8 +1216,8 @@ Partial Public Class frmPromotionPrice
 			clsCommonFunctions.ChangeReadonlyAdvTextbox(txtCustomerGroup, Not rdoCustomerGroup.Checked Or bView, _typConnection)
 			If Not rdoCustomer.Checked Then txtCustomer.PopulateDetails(-1)
 			If Not rdoCustomerGroup.Checked Then txtCustomerGroup.PopulateDetails(-1)
-			grpCustomers.Visible = rdoMultiCustomer.Checked And pnlCustomerSelection.Visible
-			grpCustExclusions.Visible = Not rdoCustomer.Checked And pnlCustomerSelection.Visible
+			grpCustomers.Visible = rdoMultiCustomer.Checked And _ePriceType = LANTAVIA.Enums.ePromotionPriceType.SalesOrder
+			grpCustExclusions.Visible = Not rdoCustomer.Checked And _ePriceType = LANTAVIA.Enums.ePromotionPriceType.SalesOrder
 		Catch ex As Exception
 			_typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
 		End Try
