@@ -1,4 +1,5 @@
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("Client.Tests")>
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("BrataTec.Tests")>
 
 ''' <summary>
 ''' The client's start: reads Server.dat, opens the first database at its client address, sets up

@@ -115,6 +115,8 @@ Friend Class frmMenu
                 frmScreen = New DBStructure.frmProductPriceLevelsListing(gtypConnection)
             Case "mnuproductpricelevels_entry", "mnuproductpricelevels_edit", "mnuproductpricelevels_view"
                 frmScreen = New DBStructure.frmProductPriceLevels(gtypConnection)
+            Case "mnuproductlistpricedate_listbox"
+                Return New DBStructure.frmProductListPriceDateListing(gtypConnection)
             Case "mnupricelevel"
                 frmScreen = New DBStructure.frmPriceLevel(gtypConnection)
             Case "mnupricingmethodpriority_edit"
@@ -154,6 +156,8 @@ Friend Class frmMenu
         ElseIf sMenuName.EndsWith("listing") Then
             oScreen.Mode = enumFormOpeningMode.LISTING
         End If
+        ' These two build their grid (and load their rows) in Initialise, once Mode is set.
+        If TypeOf frmScreen Is DBStructure.frmPriceLevel OrElse TypeOf frmScreen Is DBStructure.frmPricingMethodPriority Then oScreen.Initialise()
         Return frmScreen
     End Function
 

@@ -778,6 +778,14 @@ CREATE TABLE [UserPrinterPreferences] (
 )
 GO
 
+CREATE TABLE [Rounding] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Digit] int NOT NULL DEFAULT 0,
+    [DirectionID] bigint NOT NULL DEFAULT 0,
+    [NearestValue] bigint NOT NULL DEFAULT 0
+)
+GO
+
 CREATE TABLE [ClientPreferences] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [GroupNameID] bigint NOT NULL DEFAULT 0,
@@ -1868,6 +1876,368 @@ CREATE TABLE [VALLATRO_Formula] (
 )
 GO
 
+CREATE TABLE [VALLATRO_BatchCard] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BatchNumber] nvarchar(255) NULL,
+    [FormulaID] bigint NOT NULL DEFAULT 0,
+    [ProcedureID] bigint NOT NULL DEFAULT 0,
+    [FMWorkCentreID] bigint NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [ScheduledDate] datetime NULL,
+    [ScheduledEndDate] datetime NULL,
+    [Quantity] float NOT NULL DEFAULT 0,
+    [UOMID] bigint NOT NULL DEFAULT 0,
+    [Labelling] nvarchar(255) NULL,
+    [Packaging] nvarchar(255) NULL,
+    [Notes] nvarchar(max) NULL,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [StartBatchTime] datetime NULL,
+    [FinishBatchTime] datetime NULL,
+    [Hours] float NOT NULL DEFAULT 0,
+    [OverheadHours] float NOT NULL DEFAULT 0,
+    [PercYield] float NOT NULL DEFAULT 0,
+    [ConformFlag] int NOT NULL DEFAULT 0,
+    [QCSpecGravity] float NOT NULL DEFAULT 0,
+    [QCDateTested] datetime NULL,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [PrintVersion] int NOT NULL DEFAULT 0,
+    [CompletedPrintFlag] int NOT NULL DEFAULT 0,
+    [CompletionDate] datetime NULL,
+    [TestedByID] bigint NOT NULL DEFAULT 0,
+    [ReviewedByID] bigint NOT NULL DEFAULT 0,
+    [IssuedDate] datetime NULL,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [MasterBatchID] bigint NOT NULL DEFAULT 0,
+    [QtyCompleted] decimal(18,6) NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [TotalLabourCost] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalMaterialCost] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalOverheadCost] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalPackagingCost] decimal(18,6) NOT NULL DEFAULT 0,
+    [FormulaQty] decimal(18,6) NOT NULL DEFAULT 0,
+    [ParentBatchCardID] bigint NOT NULL DEFAULT 0,
+    [TopMostBatchCardID] bigint NOT NULL DEFAULT 0,
+    [ActivePickJobID] bigint NOT NULL DEFAULT 0,
+    [PickedQty] float NOT NULL DEFAULT 0,
+    [TargetAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [TargetUOMID] bigint NOT NULL DEFAULT 0,
+    [MultipleProdFlag] int NOT NULL DEFAULT 0,
+    [EstDueDate] datetime NULL
+)
+GO
+
+CREATE TABLE [VALLATRO_BatchCardCompletePart] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BatchCardID] bigint NOT NULL DEFAULT 0,
+    [BatchCompletionID] bigint NOT NULL DEFAULT 0,
+    [BatchCardPartsUsedID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [GradeID] bigint NOT NULL DEFAULT 0,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [Quantity] float NOT NULL DEFAULT 0,
+    [MixName] nvarchar(255) NULL,
+    [IssueNo] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [VALLATRO_BatchCardHistory] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [LogWhen] datetime NULL,
+    [ActionType] int NOT NULL DEFAULT 0,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [BatchCardID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [VALLATRO_BatchCardLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BatchCardID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [StdQuantity] float NOT NULL DEFAULT 0,
+    [UOMID] bigint NOT NULL DEFAULT 0,
+    [ActualQuantity] float NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [SOHStdQuantity] float NOT NULL DEFAULT 0,
+    [SOHActualQty] float NOT NULL DEFAULT 0,
+    [ProductCost] float NOT NULL DEFAULT 0,
+    [MixName] nvarchar(255) NULL,
+    [SOHStdQtyCompleted] float NOT NULL DEFAULT 0,
+    [IsPackaging] int NOT NULL DEFAULT 0,
+    [IsPrePack] int NOT NULL DEFAULT 0,
+    [Wastage] decimal(18,6) NOT NULL DEFAULT 0,
+    [TargetAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [TargetUOMID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [VALLATRO_BatchCardLoadSeq] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BatchCardPartsUsedID] bigint NOT NULL DEFAULT 0,
+    [SplitOriginalID] bigint NOT NULL DEFAULT 0,
+    [SeqPickedQty] float NOT NULL DEFAULT 0,
+    [SeqUsedQty] float NOT NULL DEFAULT 0,
+    [DoNotLoad] int NOT NULL DEFAULT 0,
+    [ReadyToLoad] int NOT NULL DEFAULT 0,
+    [Sequence] int NOT NULL DEFAULT 0,
+    [Quantity] float NOT NULL DEFAULT 0,
+    [StartTime] datetime NULL,
+    [EndTime] datetime NULL,
+    [BatchHasBeenSplit] int NOT NULL DEFAULT 0,
+    [ThisLoadComplete] int NOT NULL DEFAULT 0,
+    [LoadFullyUsed] int NOT NULL DEFAULT 0,
+    [UsedForOutputQty] float NOT NULL DEFAULT 0,
+    [OutputQty] float NOT NULL DEFAULT 0,
+    [OutputUOMID] bigint NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [VALLATRO_BatchCardPartsUsed] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BatchCardID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [GradeID] bigint NOT NULL DEFAULT 0,
+    [UOMID] bigint NOT NULL DEFAULT 0,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [UsedQty] decimal(18,6) NOT NULL DEFAULT 0,
+    [PickedQty] decimal(18,6) NOT NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [IssueNo] int NOT NULL DEFAULT 0,
+    [MixName] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [VALLATRO_BatchCardPlan] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BatchPlanHeaderID] bigint NOT NULL DEFAULT 0,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [TopMostMasterBatchID] bigint NOT NULL DEFAULT 0,
+    [DependencyDepth] int NOT NULL DEFAULT 0,
+    [BatchCardID] bigint NOT NULL DEFAULT 0,
+    [WorkCentreID] bigint NOT NULL DEFAULT 0,
+    [ShiftID] bigint NOT NULL DEFAULT 0,
+    [BatchDateTime] datetime NULL,
+    [ShiftStartDate] datetime NULL,
+    [DurationHours] decimal(18,6) NOT NULL DEFAULT 0,
+    [Quantity] decimal(18,6) NOT NULL DEFAULT 0,
+    [UOMID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [VALLATRO_BatchCardProcLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BatchCardID] bigint NOT NULL DEFAULT 0,
+    [LineNumber] int NOT NULL DEFAULT 0,
+    [LineTypeID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NULL,
+    [BlockText] nvarchar(255) NULL,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [CommentID] bigint NOT NULL DEFAULT 0,
+    [Quantity] float NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [VALLATRO_BatchCardProduct] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BatchCardID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [EstimatedQty] float NOT NULL DEFAULT 0,
+    [ProdAltUOMID] bigint NOT NULL DEFAULT 0,
+    [SOHEstimatedQty] float NOT NULL DEFAULT 0,
+    [SOHCompletedQty] float NOT NULL DEFAULT 0,
+    [PickedQty] float NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [VALLATRO_Procedure] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [FormulaID] bigint NOT NULL DEFAULT 0,
+    [DefaultEntry] int NOT NULL DEFAULT 0,
+    [IssueNo] int NOT NULL DEFAULT 0,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [FGWarehouseID] bigint NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [LastUpdated] datetime NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [Hours] float NOT NULL DEFAULT 0,
+    [OverheadHours] float NOT NULL DEFAULT 0,
+    [LastUpdatedByID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [VALLATRO_ProcedureHistory] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProcedureID] bigint NOT NULL DEFAULT 0,
+    [Action] bigint NOT NULL DEFAULT 0,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [LogWhen] datetime NULL
+)
+GO
+
+CREATE TABLE [VALLATRO_ProcedureLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProcedureID] bigint NOT NULL DEFAULT 0,
+    [LineNumber] int NOT NULL DEFAULT 0,
+    [LineTypeID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NULL,
+    [BlockText] nvarchar(255) NULL,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [CommentID] bigint NOT NULL DEFAULT 0,
+    [Quantity] float NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [VALLATRO_ProcedureFinProduct] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProcedureID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [UnitsPerHour] decimal(18,6) NOT NULL DEFAULT 0,
+    [NumberOfPersons] decimal(18,6) NOT NULL DEFAULT 0,
+    [OverheadHours] decimal(18,6) NOT NULL DEFAULT 0,
+    [LabourHours] decimal(18,6) NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [DebtorInvoiceFee] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [FeeType] int NOT NULL DEFAULT 0,
+    [CalcType] int NOT NULL DEFAULT 0,
+    [Amount] decimal(18,6) NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NULL,
+    [ChargeTypeID] bigint NOT NULL DEFAULT 0,
+    [EffectiveDate] datetime NULL
+)
+GO
+
+CREATE TABLE [DebtorGLAccount] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [GLAccountID] bigint NOT NULL DEFAULT 0,
+    [GLLocationID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [DebtorSubcontractor] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [SubcontractorID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [DebtorDocumentFormat] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [ReportItemID] bigint NOT NULL DEFAULT 0,
+    [PrintFormID] bigint NOT NULL DEFAULT 0,
+    [EmailFormID] bigint NOT NULL DEFAULT 0,
+    [DataWizardReportID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_PreInvoiceHeader] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [InvoiceRunID] bigint NOT NULL DEFAULT 0,
+    [ConsolidateInv] int NOT NULL DEFAULT 0,
+    [CustAddrID] bigint NOT NULL DEFAULT 0,
+    [CustCode] nvarchar(255) NULL,
+    [CustContact] nvarchar(255) NULL,
+    [CustID] bigint NOT NULL DEFAULT 0,
+    [CustName] nvarchar(255) NULL,
+    [DateField1] datetime NULL,
+    [DateField2] datetime NULL,
+    [LanguageID] bigint NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [NumField1] float NOT NULL DEFAULT 0,
+    [NumField10] float NOT NULL DEFAULT 0,
+    [NumField2] float NOT NULL DEFAULT 0,
+    [NumField3] float NOT NULL DEFAULT 0,
+    [NumField4] float NOT NULL DEFAULT 0,
+    [NumField5] float NOT NULL DEFAULT 0,
+    [NumField6] float NOT NULL DEFAULT 0,
+    [NumField7] float NOT NULL DEFAULT 0,
+    [NumField8] float NOT NULL DEFAULT 0,
+    [NumField9] float NOT NULL DEFAULT 0,
+    [SubTotal] decimal(18,6) NOT NULL DEFAULT 0,
+    [TextField1] nvarchar(255) NULL,
+    [TextField5] nvarchar(255) NULL,
+    [TotalAmount] float NOT NULL DEFAULT 0,
+    [TotalExtras] float NOT NULL DEFAULT 0,
+    [TotalTax] float NOT NULL DEFAULT 0,
+    [Type_InvCred] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_PreInvoiceLines] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Amount] float NOT NULL DEFAULT 0,
+    [DateField1] datetime NULL,
+    [DateField2] datetime NULL,
+    [FlagField1] int NOT NULL DEFAULT 0,
+    [FlagField2] int NOT NULL DEFAULT 0,
+    [FlagField3] int NOT NULL DEFAULT 0,
+    [LineID] bigint NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [NumField1] float NOT NULL DEFAULT 0,
+    [NumField10] float NOT NULL DEFAULT 0,
+    [NumField2] float NOT NULL DEFAULT 0,
+    [NumField3] float NOT NULL DEFAULT 0,
+    [NumField4] float NOT NULL DEFAULT 0,
+    [NumField5] float NOT NULL DEFAULT 0,
+    [NumField6] float NOT NULL DEFAULT 0,
+    [NumField7] float NOT NULL DEFAULT 0,
+    [NumField8] float NOT NULL DEFAULT 0,
+    [NumField9] float NOT NULL DEFAULT 0,
+    [PreInvoiceHeaderID] bigint NOT NULL DEFAULT 0,
+    [Qty] float NOT NULL DEFAULT 0,
+    [TextField1] nvarchar(255) NULL,
+    [TextField10] nvarchar(255) NULL,
+    [TextField11] nvarchar(255) NULL,
+    [TextField12] nvarchar(255) NULL,
+    [TextField13] nvarchar(255) NULL,
+    [TextField14] nvarchar(255) NULL,
+    [TextField15] nvarchar(255) NULL,
+    [TextField2] nvarchar(255) NULL,
+    [TextField3] nvarchar(255) NULL,
+    [TextField4] nvarchar(255) NULL,
+    [TextField5] nvarchar(255) NULL,
+    [TextField6] nvarchar(255) NULL,
+    [TextField7] nvarchar(255) NULL,
+    [TextField8] nvarchar(255) NULL,
+    [TextField9] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [FMS_PreInvoiceSublines] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DocumentLineID] bigint NOT NULL DEFAULT 0,
+    [LineID] bigint NOT NULL DEFAULT 0,
+    [NumField1] float NOT NULL DEFAULT 0,
+    [NumField2] float NOT NULL DEFAULT 0,
+    [NumField3] float NOT NULL DEFAULT 0,
+    [NumField4] float NOT NULL DEFAULT 0,
+    [NumField5] float NOT NULL DEFAULT 0,
+    [NumField6] float NOT NULL DEFAULT 0,
+    [NumField7] float NOT NULL DEFAULT 0,
+    [PreInvoiceLineID] bigint NOT NULL DEFAULT 0,
+    [TextField1] nvarchar(255) NULL,
+    [TextField2] nvarchar(255) NULL,
+    [TextField3] nvarchar(255) NULL,
+    [TextField4] nvarchar(255) NULL,
+    [TextField5] nvarchar(255) NULL,
+    [NumField8] float NOT NULL DEFAULT 0
+)
+GO
+
 CREATE TABLE [UnavailableDates] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [DateDayUnavail] datetime NULL,
@@ -2084,7 +2454,8 @@ CREATE TABLE [SyncFixScripts] (
     [LastUpdated] datetime NULL,
     [LastUserID] bigint NOT NULL DEFAULT 0,
     [LastExecuted] datetime NULL,
-    [Notes] nvarchar(max) NULL
+    [Notes] nvarchar(max) NULL,
+    [GUID] nvarchar(50) NULL
 )
 GO
 
@@ -2181,10 +2552,13 @@ INSERT INTO [UserCategory] ([UserName], [Category]) VALUES ('O4mvcSIfFFbRnGHjhL8
 INSERT INTO [SystemInfo] ([PasswordsUpdated], [PasswordsHashed]) VALUES (1, 1)
 GO
 
--- Yes/No (clsYesNoVar finds each by NumField1) and the record lock types that the security,
+-- Yes/No (clsYesNoVar finds each by NumField1), the rounding directions (enumRoundingDirection in
+-- NumField1, for frmRounding) and the record lock types that the security,
 -- promotion and preference screens look up (by NumField1 or by ID, both the eRecordLockType value).
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('YESNO', 'Yes', 'Yes', 1)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('YESNO', 'No', 'No', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('ROUNDING_DIRECTION', 'Up', 'Round up', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('ROUNDING_DIRECTION', 'Down', 'Round down', 2)
 SET IDENTITY_INSERT [Param] ON
 INSERT INTO [Param] ([ID], [Param], [Code], [Description], [NumField1]) VALUES (204, 'RECORD_LOCK_TYPE', '204', 'Promotion Price', 204)
 INSERT INTO [Param] ([ID], [Param], [Code], [Description], [NumField1]) VALUES (228, 'RECORD_LOCK_TYPE', '228', 'User', 228)
@@ -2194,6 +2568,43 @@ INSERT INTO [Param] ([ID], [Param], [Code], [Description], [NumField1]) VALUES (
 INSERT INTO [Param] ([ID], [Param], [Code], [Description], [NumField1]) VALUES (265, 'RECORD_LOCK_TYPE', '265', 'Client Preferences', 265)
 INSERT INTO [Param] ([ID], [Param], [Code], [Description], [NumField1]) VALUES (268, 'RECORD_LOCK_TYPE', '268', 'User Editable Client Preferences', 268)
 SET IDENTITY_INSERT [Param] OFF
+GO
+
+-- The messages the security screens show (Handler.MLMsg_Handler; %V1% is the value the call passes).
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmUser_1', 'The password and the confirmed password are not the same.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmUser_2', 'The country entered was not found.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmUser_3', 'Please enter a user code.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmUser_4', 'Please enter a password for the new user.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmUser_6', 'No user is selected.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmUser_7', 'This user code is already in use.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmUser_8', 'Please select a country.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmUser_9', 'This driver is already linked to user %V1%.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmUser_10', 'The user code has changed: please enter a new password.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmUser_11', 'Please select at least one warehouse, or untick Restrict Warehouses.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmUser_12', 'The default warehouse must be one of the user''s warehouses.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmUser_13', 'You may not change a user with access to warehouses you are not allowed.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmUser_14', 'You are restricted to warehouses, so the user must be too.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmUser_15', 'The password must be at least 6 characters with a letter and a digit.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmChangePassword_1', 'Your password has been changed.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmChangePassword_2', 'The old password is not correct.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmChangePassword_3', 'The new password and the confirmed password are not the same.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmUserGroup_1', 'Please enter a group code.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmUserGroup_2', 'No user group is selected.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmUserGroup_3', 'These groups use touch screen access: %V1%')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmUserGroup_7', 'This user group code is already in use.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmUerGroup_01', 'Save the changes to this user group?')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmFunctionGroup_1', 'Please enter a group name.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmFunctionGroup_2', 'No function group is selected.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmFunctionGroup_7', 'This function group name is already in use.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmFunctionGroup_8', 'Save the changes to this function group?')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmFunction_1', 'Please select a function first.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmFunction_2', 'This function has sub-functions. Remove it and all of them?')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmFunction_3', 'The functions have been saved.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('stdEmptyInvalid', '%V1% must not be empty.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('stdRecordLocked', 'This record is being edited by %V1%.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('stdNotLockedError', 'This record is no longer locked for you: it was not saved.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('PasswordsUpdateError', 'The passwords could not be updated.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsSecurity_ParentNotFound', 'The parent menu item %V1% was not found.')
 GO
 
 -- ---------------------------------------------------------------- Grid configurations of the listings and grids the jobs open

@@ -207,7 +207,7 @@ Public Class clsAAE_RFIDScanner
             End If
 
             ' Lines are split on CR LF, and any bare LF left in a line is removed.
-            sFileLinesArray = sFileLines.Split(vbNewLine, StringSplitOptions.None)
+            sFileLinesArray = sFileLines.Split({vbNewLine}, StringSplitOptions.None)
 
             For i = 0 To sFileLinesArray.Length - 1
                 sFileLine = sFileLinesArray(i)

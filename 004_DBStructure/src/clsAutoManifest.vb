@@ -479,7 +479,7 @@ Public Class clsAutoManifest
                     GoTo ExitPoint
                 End If
 
-                OldDebugwriteline("Manifests to be created " & vbCrLf & sMissingDeliveryRuns & sMissingManifestTemplates)
+                clsCommonFunctions.DebugWriteline("Manifests to be created " & vbCrLf & sMissingDeliveryRuns & sMissingManifestTemplates)
                 ' if there are deliveryRow(s) and/or PickupRow(s) AND the user has said they want them to be manifested
                 '   create Manifest Headers and assign the lines to the associated Manifest headers
 
@@ -498,7 +498,7 @@ Public Class clsAutoManifest
                     ' the tracking lines each placed consignment adds.
                     For Each cd As DelRunChunk.ConsignDetail In typDelRun.dicValidConsignment(e_ManifestJobType.emjPickup).OrderBy(Function(x) x.DropSequence)
                         If cd.lstConsignmentTrackingID IsNot Nothing Then
-                            If clsTMS_Manifest.SetConsignmentToManifest(iSeqNum, cd.lstConsignmentTrackingID, lManifestID,, cd.eManifestType, tp, typConnection) Then
+                            If clsTMS_Manifest.SetConsignmentToManifest(iSeqNum, cd.lstConsignmentTrackingID, lManifestID, 0, cd.eManifestType, tp, typConnection) Then
                                 iSeqNum += cd.lstConsignmentTrackingID.Count
 
                             End If
@@ -595,7 +595,7 @@ Public Class clsAutoManifest
                     ' positions 0 to 2 for a consignment with 3 lines, then 3 onward for the next.
                     For Each cd As DelRunChunk.ConsignDetail In typDelRun.dicValidConsignment(e_ManifestJobType.emjDelivery).OrderBy(Function(x) x.DropSequence)
                         If cd.lstConsignmentTrackingID IsNot Nothing Then
-                            If clsTMS_Manifest.SetConsignmentToManifest(iSeqNum, cd.lstConsignmentTrackingID, lManifestID,, cd.eManifestType, tp, typConnection) Then
+                            If clsTMS_Manifest.SetConsignmentToManifest(iSeqNum, cd.lstConsignmentTrackingID, lManifestID, 0, cd.eManifestType, tp, typConnection) Then
                                 typAutoManifestResults.iConsignmentsProcessed += 1
                                 If bRunningInScheduler Then
                                     typAutoManifestResults.sMessage += vbCrLf & vbTab &
@@ -612,7 +612,7 @@ Public Class clsAutoManifest
                         End If
                     Next
 
-                    If Not clsTMS_Manifest.UpdateDocumentDeliveryDates(dbMan, typConnection) Then
+                    If Not clsTMS_Manifest.UpdateDocumentDeliveryDates(dbMan, typConnection, False) Then
                         bRtn = False
                     End If
 

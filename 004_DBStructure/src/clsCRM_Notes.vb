@@ -511,7 +511,7 @@ Public Class clsCRM_Notes
         Try
             ' The lookup searches CRM_Notes by TxnNo, and both the code and the description return
             ' TxnNo.
-            Return clsCommonFunctions.GetDetail(lID, sCode, sDescription, eSearch, "CRM_Notes", "TxnNo", "TxnNo",,, chlHandler)
+            Return clsCommonFunctions.GetDetail(lID, sCode, sDescription, eSearch, "CRM_Notes", "TxnNo", "TxnNo", False, "", chlHandler)
         Catch ex As Exception
             chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex)
         End Try

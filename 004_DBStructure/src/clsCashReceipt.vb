@@ -36,4 +36,87 @@ Public Class clsCashReceipt
         Return typCashReceipt
     End Function
 
+    ''' <summary>
+    ''' The insert of a receipt's lines, for the receipt in sSQL_HeaderID (an ID or an SQL variable).
+    ''' </summary>
+    Private Shared Function GetSQL_InsertLines(ByVal typCashReceipt As cls_FMS_CashReceiptsHeader, ByVal sSQL_HeaderID As String) As String
+        Dim sSQL As String = ""
+        If typCashReceipt.Details Is Nothing Then Return ""
+        For Each typLine As cls_FMS_CashReceiptsLines In typCashReceipt.Details
+            If typLine Is Nothing Then Continue For
+            sSQL &= " INSERT INTO [FMS_CashReceiptsLines] ([CashReceiptsHeaderID], [DocRefTypeID], [DocRefID], [AmountPaid], [DiscountAllowed], [Adjustments], [WithholdingTaxAmount]) VALUES ("
+            sSQL &= sSQL_HeaderID & ", " & typLine.DocRefTypeID & ", " & typLine.DocRefID & ", " & CStr(typLine.AmountPaid) & ", " & CStr(typLine.DiscountAllowed) & ", " & CStr(typLine.Adjustments) & ", " & CStr(typLine.WithholdingTaxAmount) & ") " & vbNewLine
+        Next
+        Return sSQL
+    End Function
+
+    ''' <summary>
+    ''' The receipt in the debtors ledger: a receipt transaction for the amount received (negative),
+    ''' left unallocated, and the debtor's balance lowered by it. sSQL_HeaderID names the receipt.
+    ''' </summary>
+    Private Shared Function GetSQL_PostToLedger(ByVal typCashReceipt As cls_FMS_CashReceiptsHeader, ByVal lGLPeriodID As Long, ByVal sSQL_HeaderID As String, ByVal typConnection As IConnectionVars) As String
+        Dim typTxn As New cls_DebtorTransaction
+        With typTxn
+            .TransactionTypeID = clsParamVar.GetID(typConnection, "DEBTOR_TXN_RECORD_TYPE", eDebtorTransactionRecordType.Receipt)
+            .DocumentTypeID = clsParamVar.GetID(typConnection, "DOCUMENT_REF_TYPE", eDocumentReferenceType.UnAllocatedCash)
+            .PaymentTypeID = clsParamVar.GetID(typConnection, "DOCUMENT_REF_TYPE", eDocumentReferenceType.Debtor_Receipt)
+            .DebtorID = typCashReceipt.CustomerID
+            .CurrencyID = typCashReceipt.CurrencyID
+            .GLPeriodID = lGLPeriodID
+            .RecordDate = typCashReceipt.ReceiptDate
+            .TransactionDate = Now
+            .OriginalDate = typCashReceipt.ReceiptDate
+            .DueDate = typCashReceipt.ReceiptDate
+            .OriginalAmount = -CDbl(typCashReceipt.TotalAmount)
+            .TransactionAmount = -CDbl(typCashReceipt.TotalAmount)
+            .ClosingBalanceAmount = -typCashReceipt.TotalAmount
+            .AutoAllocation = YesNoType.Yes
+            .IsReversed = YesNoType.No
+        End With
+        Dim sSQL As String = clsDebtorTransaction.GetSQL_Insert_DebtorTransaction(typTxn, typConnection, sSQL_HeaderID, sSQL_HeaderID) & vbNewLine
+        sSQL &= clsDebtor.GetSQL_Update_DebtorCurrentBalance(typCashReceipt.CustomerID, -CDbl(typCashReceipt.TotalAmount), typConnection) & vbNewLine
+        Return sSQL
+    End Function
+
+    ''' <summary>
+    ''' The SQL that adds a receipt with its lines in GL period lGLPeriodID and, with bPostToLedger,
+    ''' posts it to the debtors ledger (GetSQL_PostToLedger). bDoNotGenerateNumber keeps the
+    ''' receipt's own number. The movements are the caller's.
+    ''' </summary>
+    Public Shared Function GetSQL_InsertCashReceipt(ByVal typCashReceipt As cls_FMS_CashReceiptsHeader, ByVal bPostToLedger As Boolean, ByVal lGLPeriodID As Long, ByVal typConnection As IConnectionVars, ByVal bDoNotGenerateNumber As Boolean) As String
+        Dim sSQL As String = ""
+        Try
+            typCashReceipt.GLPeriodID = lGLPeriodID
+            sSQL = clsCashReceiptsHeader.GetSQL_Insert_FMS_CashReceiptsHeader(typCashReceipt, False, typConnection, bDoNotGenerateNumber) & vbNewLine
+            sSQL &= " DECLARE @CashReceiptID BIGINT " & vbNewLine & " SET @CashReceiptID = SCOPE_IDENTITY() " & vbNewLine
+            sSQL &= GetSQL_InsertLines(typCashReceipt, "@CashReceiptID")
+            If bPostToLedger Then sSQL &= GetSQL_PostToLedger(typCashReceipt, lGLPeriodID, "@CashReceiptID", typConnection)
+        Catch ex As Exception
+            sSQL = ""
+            typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return sSQL
+    End Function
+
+    ''' <summary>
+    ''' The SQL that writes an existing receipt back in GL period lGLPeriodID, its lines replaced
+    ''' when bReplaceLines, and with bPostToLedger posts it to the debtors ledger.
+    ''' </summary>
+    Public Shared Function GetSQL_UpdateCashReceipt(ByVal typCashReceipt As cls_FMS_CashReceiptsHeader, ByVal bPostToLedger As Boolean, ByVal lGLPeriodID As Long, ByVal typConnection As IConnectionVars, ByVal bReplaceLines As Boolean) As String
+        Dim sSQL As String = ""
+        Try
+            typCashReceipt.GLPeriodID = lGLPeriodID
+            sSQL = clsCashReceiptsHeader.GetSQL_Update_FMS_CashReceiptsHeader(typCashReceipt, False, typConnection) & vbNewLine
+            If bReplaceLines Then
+                sSQL &= " DELETE FROM [FMS_CashReceiptsLines] WHERE [CashReceiptsHeaderID] = " & typCashReceipt.ID & vbNewLine
+                sSQL &= GetSQL_InsertLines(typCashReceipt, CStr(typCashReceipt.ID))
+            End If
+            If bPostToLedger Then sSQL &= GetSQL_PostToLedger(typCashReceipt, lGLPeriodID, CStr(typCashReceipt.ID), typConnection)
+        Catch ex As Exception
+            sSQL = ""
+            typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return sSQL
+    End Function
+
 End Class

@@ -85,12 +85,12 @@ Public Class clsCommodityFunction
             Dim dsTemp As DataSet = typConnection.dbcConnector.GetDataSet(sSQLQuery)
             ' Any result other than the three handled ones falls through to False.
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dsTemp)
-                Case SharedVariables.enumQueryResult.ERROR
+                Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
                     Return False
-                Case SharedVariables.enumQueryResult.NORECORDS
+                Case TrueFalseErrorType.True
                     Return False
-                Case SharedVariables.enumQueryResult.SUCCESS
+                Case TrueFalseErrorType.False
                     Return True
             End Select
         Catch ex As Exception

@@ -135,9 +135,7 @@ Partial Public Class clsCustomerOrder
                 dTotalQty += dStockRemain
             Next
             ' If the pick face lacks stock, the order is not auto-despatched.
-            If Not EnsurePickFaceHasSufficientStock(typOrder, typConnection, True, False, True) Then
-                AutoDespatch = False
-            End If
+            AutoDespatch = EnsurePickFaceHasSufficientStock(typOrder, typConnection, True, False, True)
             If AutoDespatch AndAlso dTotalQty = 0 Then
                 ' The order is saved as READY_TO_DESPATCH, and the result of the save becomes the
                 ' return value.
@@ -148,6 +146,38 @@ Partial Public Class clsCustomerOrder
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
     End Function
+    ''' <summary>
+    ''' True when each stock row the order's batch lines take from still holds what they take
+    ''' (SOHQty at least the sum of their SOHQtyShipped); with bShortStockFails a batch line booked to
+    ''' the short-stock location (bin -99, no stock) fails it too. bX and bY are kept for the
+    ''' callers' shape and not read. False on an error.
+    ''' </summary>
+    Private Shared Function EnsurePickFaceHasSufficientStock(ByVal typCustomerOrder As cls_CustomerOrder, ByVal typConnection As IConnectionVars, ByVal bShortStockFails As Boolean,
+                                                             Optional ByVal bX As Boolean = False, Optional ByVal bY As Boolean = False) As Boolean
+        Try
+            Dim dicTaken As New Dictionary(Of Long, Double)
+            For Each typLine As cls_CustomerOrderLine In typCustomerOrder.CustomerOrderLines
+                If typLine.BatchDetailLines Is Nothing Then Continue For
+                For Each typBatch As cls_CustomerOrderBatchDetail In typLine.BatchDetailLines
+                    If typBatch.ProdWHBatchBinID <= 0 OrElse typBatch.SOHQtyShipped = 0 Then Continue For
+                    dicTaken(typBatch.ProdWHBatchBinID) = If(dicTaken.ContainsKey(typBatch.ProdWHBatchBinID), dicTaken(typBatch.ProdWHBatchBinID), 0) + CDbl(typBatch.SOHQtyShipped)
+                Next
+            Next
+            For Each kvpTaken As KeyValuePair(Of Long, Double) In dicTaken
+                Dim typStock As cls_WMS_ProdWHBatchBin = clsProductWarehouseBatchBin.GetWMS_ProdWHBatchBin(kvpTaken.Key, typConnection)
+                If typStock.BinLocationID = -99 Then
+                    If bShortStockFails Then Return False
+                ElseIf typStock.ID = 0 OrElse typStock.SOHQty < kvpTaken.Value Then
+                    Return False
+                End If
+            Next
+            Return True
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return False
+    End Function
+
     Private Sub ConsolidateOrders(ByRef lstBulkPickSlipsCreated As List(Of Long), lstOrders As List(Of Long), typConnection As IConnectionVars)
         Try
             ' An empty list would produce a VALUES clause with no rows, so there is nothing to
@@ -402,6 +432,65 @@ Partial Public Class clsCustomerOrder
         End Try
         Return bResult
     End Function
+    ''' <summary>
+    ''' Repicks an over-reserved stock row (ReservedQty above SOHQty): unpicked reservations on it,
+    ''' latest orders first, move whole to other rows of the same stock (principal, product,
+    ''' warehouse, batch, grade and dates) with room for them, until the excess is gone. In its own
+    ''' transaction. True when nothing is over-reserved any more; False (the queue entry stays) when
+    ''' no other row can take the rest or on a failure.
+    ''' </summary>
+    Private Shared Function ProcessProdWHBatchBin(lProdWHBatchBinID As Long, typConnection As IConnectionVars) As Boolean
+        Dim bResult As Boolean = False
+        Try
+            Dim typBin As cls_WMS_ProdWHBatchBin = clsProductWarehouseBatchBin.GetWMS_ProdWHBatchBin(lProdWHBatchBinID, typConnection)
+            If typBin Is Nothing OrElse typBin.ID = 0 Then Return False
+            Dim dExcess As Double = CDbl(typBin.ReservedQty) - CDbl(typBin.SOHQty)
+            If dExcess <= 0 Then Return True
+
+            Dim dtsReservations As DataSet = typConnection.dbcConnector.GetDataSet("SELECT ID, SOHQtyShipped FROM CustomerOrderBatchDetail WHERE ProdWHBatchBinID = " & lProdWHBatchBinID &
+                                                                                   " AND PickedFlag = 0 AND SOHQtyShipped > 0 ORDER BY CustomerOrderID DESC, ID DESC")
+            Dim sSameStock As String = " WHERE ID <> " & lProdWHBatchBinID & " AND PrincipalID = " & typBin.PrincipalID & " AND ProductID = " & typBin.ProductID &
+                                       " AND WarehouseID = " & typBin.WarehouseID & " AND GradeID = " & typBin.GradeID & " AND BinLocationID > 0 " &
+                                       " AND Serial_Batch = " & typConnection.dbcConnector.Str2SQL(If(typBin.Serial_Batch, "")) &
+                                       If(typBin.UseByDate = Date.MinValue, " AND UseByDate IS NULL ", " AND UseByDate = " & typConnection.dbcConnector.Date2SQL(typBin.UseByDate)) &
+                                       If(typBin.MfgDate = Date.MinValue, " AND MfgDate IS NULL ", " AND MfgDate = " & typConnection.dbcConnector.Date2SQL(typBin.MfgDate)) &
+                                       " AND SOHQty - ReservedQty > 0 ORDER BY BinLocationID "
+            Dim dtsOtherRows As DataSet = typConnection.dbcConnector.GetDataSet("SELECT ID, SOHQty - ReservedQty AS FreeQty FROM WMS_ProdWHBatchBin " & sSameStock)
+            If typConnection.dbcConnector.DatasetIsEmpty(dtsReservations) <> TrueFalseErrorType.False OrElse
+               typConnection.dbcConnector.DatasetIsEmpty(dtsOtherRows) <> TrueFalseErrorType.False Then Return False
+
+            Dim lstFree As New List(Of KeyValuePair(Of Long, Double))
+            For Each rowOther As DataRow In dtsOtherRows.Tables(0).Rows
+                lstFree.Add(New KeyValuePair(Of Long, Double)(CLng(rowOther("ID")), CDbl(rowOther("FreeQty"))))
+            Next
+            Dim sbSQL As New StringBuilder
+            For Each rowReservation As DataRow In dtsReservations.Tables(0).Rows
+                If dExcess <= 0 Then Exit For
+                Dim dQty As Double = CDbl(rowReservation("SOHQtyShipped"))
+                Dim iTarget As Integer = lstFree.FindIndex(Function(kvpRow) kvpRow.Value >= dQty)
+                If iTarget < 0 Then Continue For
+                Dim lTargetID As Long = lstFree(iTarget).Key
+                lstFree(iTarget) = New KeyValuePair(Of Long, Double)(lTargetID, lstFree(iTarget).Value - dQty)
+                sbSQL.AppendLine("UPDATE CustomerOrderBatchDetail SET ProdWHBatchBinID = " & lTargetID & " WHERE ID = " & CLng(rowReservation("ID")))
+                sbSQL.AppendLine(clsProductWarehouseBatchBin.GetSQL_IncreaseAmounts(-dQty, 0, lProdWHBatchBinID, typConnection))
+                sbSQL.AppendLine(clsProductWarehouseBatchBin.GetSQL_IncreaseAmounts(dQty, 0, lTargetID, typConnection))
+                dExcess -= dQty
+            Next
+            If sbSQL.Length = 0 Then Return False
+
+            typConnection.dbcConnector.BeginTransaction()
+            bResult = typConnection.dbcConnector.ExecTransaction(sbSQL.ToString)
+            If bResult Then bResult = typConnection.dbcConnector.CommitTransaction()
+            If Not bResult Then typConnection.dbcConnector.RollbackTransaction()
+            If bResult Then bResult = (dExcess <= 0)
+        Catch ex As Exception
+            typConnection.dbcConnector.RollbackTransaction()
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            bResult = False
+        End Try
+        Return bResult
+    End Function
+
     Private Shared Function GetOverReservedRecords(lCustomerOrderID As Long, typConnection As IConnectionVars) As List(Of Long)
         Dim lstIDs As New List(Of Long)
         Try

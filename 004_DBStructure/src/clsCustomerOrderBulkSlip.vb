@@ -129,7 +129,7 @@ Public Class clsCustomerOrderBulkSlip
             ' GetSQL_Insert_CustomerOrderBulkSlip refers to it. That insert text cannot run on its
             ' own, and the generated number must fit nvarchar(20).
             sSQL += "DECLARE @OrderNo as nvarchar(20)" & vbCrLf
-            sSQL &= "SET @OrderNo = (" & GenerateNumber(typConnection, "CUSTOMER_ORDER_BULK_SLIP") & ")" & vbCrLf
+            sSQL &= "SET @OrderNo = (" & clsCommonFunctions.GenerateNumber(typConnection, "CUSTOMER_ORDER_BULK_SLIP") & ")" & vbCrLf
 
             sSQL &= GetSQL_Insert_CustomerOrderBulkSlip(typCustomerOrderBulkSlip, typConnection)
 
@@ -211,7 +211,7 @@ Public Class clsCustomerOrderBulkSlip
             sSQL &= " FROM CustomerOrder "
             sSQL &= " WHERE BulkPickSlipID = " & lBulkPickSlipID
 
-            Return CompleteTransaction(typConnection, sSQL)
+            Return clsCommonFunctions.CompleteTransaction(typConnection, sSQL)
 
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)

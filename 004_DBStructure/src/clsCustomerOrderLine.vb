@@ -196,4 +196,78 @@ Public Class clsCustomerOrderLine
         Return False
     End Function
 
+    ''' <summary>
+    ''' Takes the order's commitments (WMS_ProdWHBatch.CommittedQty) and reservations
+    ''' (WMS_ProdWHBatchBin.ReservedQty: in lDispatchBinID when bWasPicked, else each line's own bin)
+    ''' back off the stock; with bReservationsOnly the commitments stay. In the caller's open
+    ''' transaction when bWithinTxn. lOrigStatusID is the status the order had before its change.
+    ''' </summary>
+    Public Shared Function RollbackCommitments(ByVal lCustomerOrderID As Long, ByVal bWasPicked As Boolean, ByVal lDispatchBinID As Long, ByVal typConnection As IConnectionVars,
+                                               Optional ByVal bWithinTxn As Boolean = False, Optional ByVal bDoNotDelete As Boolean = False,
+                                               Optional ByVal bReservationsOnly As Boolean = False, Optional ByVal lOrigStatusID As Long = 0) As Boolean
+        Try
+            Dim sSQL As String = ""
+            If Not bReservationsOnly Then sSQL = clsCustomerOrderBatchDetail.GetSQL_RollbackCommitmentsBatch(lCustomerOrderID, typConnection) & vbNewLine
+            sSQL &= clsCustomerOrderBatchDetail.GetSQL_RollbackReservations(lCustomerOrderID, bWasPicked, lDispatchBinID, bDoNotDelete, typConnection)
+            If sSQL.Trim = "" Then Return True
+            If bWithinTxn Then Return typConnection.dbcConnector.ExecTransaction(sSQL)
+            Return typConnection.dbcConnector.ExecSQL(sSQL)
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' The SQL that puts the order's commitments (with bApplyCommitments, from its batch lines) and
+    ''' its reservations (in lDispatchBinID when bIsPicked, else each line's own bin) back onto the
+    ''' stock: the counterpart of RollbackCommitments. lNewStatusID is the status the order moves to.
+    ''' </summary>
+    Public Shared Function GetSQL_ReApplyCommittments(ByVal lCustomerOrderID As Long, ByVal typConnection As IConnectionVars, ByVal bApplyCommitments As Boolean,
+                                                      ByVal bIsPicked As Boolean, ByVal lDispatchBinID As Long, Optional ByVal bReservationsOnly As Boolean = False,
+                                                      Optional ByVal lNewStatusID As Long = 0) As String
+        Dim sSQL As String = ""
+        Try
+            If bApplyCommitments AndAlso Not bReservationsOnly Then sSQL = clsCustomerOrderBatchDetail.GetSQL_ReApplyCommitmentsBatch(lCustomerOrderID, typConnection) & vbNewLine
+            sSQL &= clsCustomerOrderBatchDetail.GetSQL_ReApplyReservations(lCustomerOrderID, bIsPicked, lDispatchBinID, typConnection)
+        Catch ex As Exception
+            sSQL = "EXEC LogCriticalError '" & MethodBase.GetCurrentMethod().Name & "'"
+            typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return sSQL
+    End Function
+
+    ''' <summary>
+    ''' The stock transactions of the order's despatch: for each batch line with stock shipped, the
+    ''' shipped stock taken out (STOCKDESPATCH) of where it stands: the order's dispatch bin once it
+    ''' was picked there, else the batch line's own bin. With bMovingStock (an order already
+    ''' despatched) the stock is only moved, so the transactions are STOCKMOVEMENT.
+    ''' </summary>
+    Public Shared Function PopulateStockTransactions(ByVal typCustomerOrder As cls_CustomerOrder, ByVal bMovingStock As Boolean, ByVal typConnection As IConnectionVars) As List(Of cls_WMS_StockTransaction)
+        Dim lstTransactions As New List(Of cls_WMS_StockTransaction)
+        Try
+            Dim bFromDispatchBin As Boolean = (typCustomerOrder.WasPicked = YesNoType.Yes AndAlso typCustomerOrder.DispatchBinID > 0)
+            For Each typLine As cls_CustomerOrderLine In typCustomerOrder.CustomerOrderLines
+                If typLine.BatchDetailLines Is Nothing Then Continue For
+                For Each typBatch As cls_CustomerOrderBatchDetail In typLine.BatchDetailLines
+                    If typBatch.SOHQtyShipped = 0 OrElse typBatch.ProdWHBatchBinID <= 0 Then Continue For
+                    Dim typBatchBin As cls_WMS_ProdWHBatchBin = clsProductWarehouseBatchBin.GetWMS_ProdWHBatchBin(typBatch.ProdWHBatchBinID, typConnection)
+                    If typBatchBin Is Nothing OrElse typBatchBin.ID = 0 Then Continue For
+                    lstTransactions.Add(New cls_WMS_StockTransaction With {
+                        .PrincipalID = typCustomerOrder.PrincipalID, .WarehouseID = typCustomerOrder.WarehouseID, .ProductID = typBatchBin.ProductID,
+                        .BinLocationID = If(bFromDispatchBin, typCustomerOrder.DispatchBinID, typBatchBin.BinLocationID), .Serial_Batch = typBatchBin.Serial_Batch,
+                        .GradeID = typBatchBin.GradeID, .UseByDate = typBatchBin.UseByDate, .MfgDate = typBatchBin.MfgDate, .PackageID = typBatch.PackageID,
+                        .TransactionType = If(bMovingStock, StockTransType.STOCKMOVEMENT, StockTransType.STOCKDESPATCH), .TransactionDate = Now,
+                        .DocumentDate = If(typCustomerOrder.DespatchDate = Date.MinValue, Today, typCustomerOrder.DespatchDate), .ReferenceID = typCustomerOrder.ID,
+                        .ReferenceDetailLineID = typLine.ID, .UserID = typConnection.chlHandler.UserID, .UOMID = typLine.ProductUOMID,
+                        .Reference = typCustomerOrder.OrderNo, .StockNotesID = typBatch._StockNotesID,
+                        .Qty = -typBatch.SOHQtyShipped, .TransactionQty = -CDbl(typBatch.QtyShipped)})
+                Next
+            Next
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return lstTransactions
+    End Function
+
 End Class

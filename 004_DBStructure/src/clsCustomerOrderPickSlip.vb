@@ -305,7 +305,7 @@ Public Class clsCustomerOrderPickSlip
 
             If sDocument.Length > 0 And sPrinterName = "" Then
                 Dim prvPrintPreview As New Print_Preview.PrintPreview(False)
-                prvPrintPreview.PrintToPrinter(sDocument, typConnection.chlHandler.ApplicationObject, hshImages)
+                prvPrintPreview.PrintToPrinter(sDocument, typConnection.chlHandler.ApplicationObject, hshImages, False)
             End If
 
         Catch ex As Exception
@@ -345,7 +345,7 @@ Public Class clsCustomerOrderPickSlip
                 If Not pstPrinter Is Nothing Then
                     prvPrintPreview.PrintToPrinter(sDocument, typConnection.chlHandler.ApplicationObject, pstPrinter, hshImages)
                 Else
-                    prvPrintPreview.PrintToPrinter(sDocument, typConnection.chlHandler.ApplicationObject, hshImages)
+                    prvPrintPreview.PrintToPrinter(sDocument, typConnection.chlHandler.ApplicationObject, hshImages, False)
                 End If
             End If
         Catch ex As Exception

@@ -8,6 +8,7 @@ Imports System.Reflection
 ''' </summary>
 Public Class clsDebtor_ML
 
+    ' The columns in the order Update_Debtor_ML lists their values.
     Private Shared ReadOnly _sColumns() As String = {"DebtorNo", "DebtorName", "PostalContactPerson", "OperationalContactPerson", "Notes", "TaxExempt", "UserDef1", "UserDef2", "UserDef3", "UserDef4", "CompBranch"}
 
     ''' <summary>
@@ -16,9 +17,19 @@ Public Class clsDebtor_ML
     Public Shared Function Update_Debtor_ML(ByVal typDebtor As cls_Debtor, ByVal typConnection As IConnectionVars) As Boolean
         Try
             Dim lstValues As New List(Of String)
-            For Each sColumn As String In _sColumns
-                lstValues.Add(typConnection.dbcConnector.Str2SQL(CStr(GetType(cls_Debtor).GetProperty(sColumn).GetValue(typDebtor))))
-            Next
+            With typDebtor
+                lstValues.Add(typConnection.dbcConnector.Str2SQL(.DebtorNo))
+                lstValues.Add(typConnection.dbcConnector.Str2SQL(.DebtorName))
+                lstValues.Add(typConnection.dbcConnector.Str2SQL(.PostalContactPerson))
+                lstValues.Add(typConnection.dbcConnector.Str2SQL(.OperationalContactPerson))
+                lstValues.Add(typConnection.dbcConnector.Str2SQL(.Notes))
+                lstValues.Add(typConnection.dbcConnector.Str2SQL(.TaxExempt))
+                lstValues.Add(typConnection.dbcConnector.Str2SQL(.UserDef1))
+                lstValues.Add(typConnection.dbcConnector.Str2SQL(.UserDef2))
+                lstValues.Add(typConnection.dbcConnector.Str2SQL(.UserDef3))
+                lstValues.Add(typConnection.dbcConnector.Str2SQL(.UserDef4))
+                lstValues.Add(typConnection.dbcConnector.Str2SQL(.CompBranch))
+            End With
             Dim sWhere As String = " WHERE [DebtorID] = " & typDebtor.ID & " AND [LanguageID] = " & typConnection.chlHandler.Language.CurrentLanguageID
             Dim sSQL As String = " IF EXISTS (SELECT [ID] FROM [Debtor_ML]" & sWhere & ")" & vbNewLine
             sSQL &= "  UPDATE [Debtor_ML] SET " & String.Join(", ", _sColumns.Select(Function(sColumn, i) "[" & sColumn & "] = " & lstValues(i))) & sWhere & vbNewLine

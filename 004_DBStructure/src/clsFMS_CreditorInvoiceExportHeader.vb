@@ -20,7 +20,9 @@ Public Class clsFMS_CreditorInvoiceExportHeader
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 Case TrueFalseErrorType.False
-                    clsPreInvoiceHeader.FillFromRow(typHeader, dtsDataset.Tables(0).Rows(0))
+                    Dim dtrRow As DataRow = dtsDataset.Tables(0).Rows(0)
+                    typHeader.Export_Number = dtrRow("Export_Number").ToString
+                    If Not IsDBNull(dtrRow("Invoice_Type")) Then typHeader.Invoice_Type = CInt(dtrRow("Invoice_Type"))
             End Select
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)

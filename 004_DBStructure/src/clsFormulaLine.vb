@@ -501,7 +501,7 @@ ExitProcedure:
                 'get the QA property master id, to use in GetSQL_VALLATRO_FormulaLine
                 strSQL = "SELECT [MasterProperties].[ID] "
                 strSQL &= " FROM [QA_MasterProperties] [MasterProperties] "
-                strSQL &= " WHERE [MasterProperties].[CategoryPID] = " & clsParamVar.GetID(typConnection, "QA_PROPERTY_CATEGORY_GROUP", clsQAPropertyCategoryGroup.enumQAPropertyCategoryGroup.ProductCode, ReturnTypes.ID, False)
+                strSQL &= " WHERE [MasterProperties].[CategoryPID] = " & clsParamVar.GetID(typConnection, "QA_PROPERTY_CATEGORY_GROUP", clsQAPropertyCategoryGroup.enumQAPropertyCategoryGroup.ProductCode, ReturnTypes.NumField1, False)
                 strSQL &= " AND [MasterProperties].[Property] = 'CountryOfOrigin' "
                 dsResults = typConnection.dbcConnector.GetDataSet(strSQL)
                 ' Check for problems, carry on when no data is returned

@@ -21,12 +21,12 @@ Public Class clsGL_Year
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 Case TrueFalseErrorType.False
                     Dim dtrRow As DataRow = dtsDataset.Tables(0).Rows(0)
-                    ' Every [FMS_GL_Year] column that the entity holds under the same name.
-                    For Each dtcColumn As DataColumn In dtrRow.Table.Columns
-                        Dim prpField As PropertyInfo = GetType(cls_FMS_GL_Year).GetProperty(dtcColumn.ColumnName)
-                        If prpField Is Nothing OrElse IsDBNull(dtrRow(dtcColumn)) Then Continue For
-                        prpField.SetValue(typYear, Convert.ChangeType(dtrRow(dtcColumn), prpField.PropertyType, Globalization.CultureInfo.InvariantCulture))
-                    Next
+                    If Not IsDBNull(dtrRow("ID")) Then typYear.ID = CLng(dtrRow("ID"))
+                    typYear.Code = dtrRow("Code").ToString
+                    typYear.Description = dtrRow("Description").ToString
+                    If Not IsDBNull(dtrRow("StartDate")) Then typYear.StartDate = CDate(dtrRow("StartDate"))
+                    If Not IsDBNull(dtrRow("EndDate")) Then typYear.EndDate = CDate(dtrRow("EndDate"))
+                    If Not IsDBNull(dtrRow("YearStatusID")) Then typYear.YearStatusID = CLng(dtrRow("YearStatusID"))
             End Select
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)

@@ -601,4 +601,35 @@ Partial Public Class clsInvoice
         Return strSQL
     End Function
 
+    ''' <summary>
+    ''' The item lines of a manual invoice (FlagField3 = 0), as GetSQL_GetSalesOrderInvoiceLines.
+    ''' </summary>
+    Private Shared Function GetSQL_GetManualInvoiceLines(ByVal lInvoiceID As Long, ByVal typConnection As IConnectionVars) As String
+        Return GetSQL_GetSalesOrderInvoiceLines(lInvoiceID, typConnection) & " ORDER BY IVL.[LineID] "
+    End Function
+
+    ''' <summary>
+    ''' The extra charge lines of a manual invoice (FlagField3 = 1): description, amount before tax,
+    ''' tax and total.
+    ''' </summary>
+    Private Shared Function GetSQL_GetManualInvoiceExtraCharges(ByVal lInvoiceID As Long, ByVal typConnection As IConnectionVars) As String
+        Dim strSQL As String = " SELECT IVL.[ID], IVL.[LineID], IVL.[Notes] AS [Description], IVL.[NumField3] AS [TotalExTax], IVL.[NumField2] AS [TaxAmount] "
+        strSQL += ", (IVL.NumField2 + IVL.NumField3) AS [Total], IVL.[NumField8] AS [TaxID] "
+        strSQL += " FROM FMS_InvoiceLines IVL "
+        strSQL += " WHERE IVL.[InvoiceHeaderID] = " & lInvoiceID & " AND IVL.[FlagField3] = " & CInt(1)
+        strSQL += " ORDER BY IVL.[LineID] "
+        Return strSQL
+    End Function
+
+    ''' <summary>
+    ''' The GL distribution of an invoice with the account numbers and names.
+    ''' </summary>
+    Private Shared Function GetSQL_GetManualInvoiceGLDistributions(ByVal typInvoice As cls_FMS_InvoiceHeader, ByVal typConnection As IConnectionVars) As String
+        Dim strSQL As String = " SELECT DST.[ID], DST.[GL_AccountID], ACC.[AccountNo], ACC.[AccountName], DST.[GL_LocationID], DST.[Description], DST.[Amount], DST.[ForeignAmount], DST.[CurrencyID] "
+        strSQL += " FROM [FMS_InvoiceDistribution] DST "
+        strSQL += " LEFT JOIN [FMS_Account] ACC ON ACC.[ID] = DST.[GL_AccountID] "
+        strSQL += " WHERE DST.[InvoiceHeaderID] = " & typInvoice.ID
+        Return strSQL
+    End Function
+
 End Class

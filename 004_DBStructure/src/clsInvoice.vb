@@ -423,4 +423,226 @@ Partial Public Class clsInvoice
         Return bResult
     End Function
 #End Region
+#Region "Pre-invoice to invoice"
+
+    ''' <summary>
+    ''' Makes an invoice of a pre-invoice: the header (numbered from the INVOICE series, dated
+    ''' dteInvoiceDate, status Entered), its lines and their sublines. lNewInvID returns the new
+    ''' invoice's ID. Runs in the caller's transaction; the pre-invoice itself stays
+    ''' (GetSQL_DeletePreInvoice removes it).
+    ''' </summary>
+    Public Shared Function CopyPreInvoiceToInvoice(ByVal lPreInvoiceID As Long, ByVal dteInvoiceDate As Date, ByRef lNewInvID As Long, ByVal typConnection As IConnectionVars) As Boolean
+        Dim bOK As Boolean = False
+        lNewInvID = 0
+        Try
+            Dim typPre As cls_FMS_PreInvoiceHeader = clsPreInvoiceHeader.GetFMS_PreInvoiceHeader(lPreInvoiceID, typConnection)
+            If typPre Is Nothing OrElse typPre.CustID = 0 Then Return False
+            Dim dtsRun As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [InvoiceRunID] FROM [FMS_PreInvoiceHeader] WHERE [ID] = " & lPreInvoiceID)
+            If _lStatusEnteredID = 0 Then _lStatusEnteredID = clsParamVar.GetID(typConnection, "INVOICE_STATUS", eInvoiceStatus.Entered)
+
+            Dim typInvoice As New cls_FMS_InvoiceHeader
+            With typInvoice
+                .ConsolidateInv = typPre.ConsolidateInv
+                .CustAddrID = typPre.CustAddrID
+                .CustCode = typPre.CustCode
+                .CustContact = typPre.CustContact
+                .CustID = typPre.CustID
+                .CustName = typPre.CustName
+                .DateField1 = dteInvoiceDate
+                .DateField2 = typPre.DateField2
+                .LanguageID = typPre.LanguageID
+                .Notes = typPre.Notes
+                .NumField1 = typPre.NumField1
+                .NumField2 = typPre.NumField2
+                .NumField3 = typPre.NumField3
+                .NumField4 = typPre.NumField4
+                .NumField5 = typPre.NumField5
+                .NumField6 = typPre.NumField6
+                .NumField7 = typPre.NumField7
+                .NumField8 = typPre.NumField8
+                .NumField9 = typPre.NumField9
+                .NumField10 = typPre.NumField10
+                .SubTotal = typPre.SubTotal
+                .TextField1 = typPre.TextField1
+                .TextField5 = typPre.TextField5
+                .TotalAmount = typPre.TotalAmount
+                .TotalExtras = typPre.TotalExtras
+                .TotalTax = typPre.TotalTax
+                .Type_InvCred = typPre.Type_InvCred
+                .StatusID = _lStatusEnteredID
+                .InvoiceUpdated = YesNoType.No
+                If typConnection.dbcConnector.DatasetIsEmpty(dtsRun) = TrueFalseErrorType.False AndAlso Not IsDBNull(dtsRun.Tables(0).Rows(0)("InvoiceRunID")) Then
+                    .InvoiceRunID = CLng(dtsRun.Tables(0).Rows(0)("InvoiceRunID"))
+                End If
+            End With
+
+            Dim sSQL As String = "DECLARE @InvNo AS Varchar(50) " & vbNewLine
+            sSQL &= " SET @InvNo = (" & clsCommonFunctions.GenerateNumber("INVOICE", typConnection, clsWarehouse.GetOrderNumberPrefix_IfUsed(0, typConnection), "", False, "", 0, False) & ")"
+            sSQL &= clsInvoiceHeader.GetSQL_Insert_FMS_InvoiceHeader(typInvoice, typConnection, " @InvNo ", -1) & vbNewLine
+            bOK = typConnection.dbcConnector.ExecTransaction(sSQL)
+            If Not bOK Then Return False
+            lNewInvID = typConnection.dbcConnector.Identity()
+
+            For Each typPreLine As cls_FMS_PreInvoiceLines In clsPreInvoiceLines.GetPreInvoiceLines(lPreInvoiceID, typConnection)
+                Dim typLine As cls_FMS_InvoiceLines = clsInvoiceLines.Populate_FMS_InvoiceLines(typPreLine, typConnection)
+                typLine.InvoiceHeaderID = lNewInvID
+                bOK = typConnection.dbcConnector.ExecTransaction(clsInvoiceLines.GetSQL_Insert_FMS_InvoiceLines(typLine, typConnection))
+                If Not bOK Then Exit For
+                Dim lNewLineID As Long = typConnection.dbcConnector.Identity()
+                sSQL = " INSERT INTO [FMS_InvoiceSublines] ([InvoiceLineID], [LineID], [TextField1], [TextField2], [TextField3], [TextField4], [TextField5], [NumField1], [NumField2], [NumField3], [NumField4], [NumField5], [NumField6], [NumField7], [DocumentLineID]) "
+                sSQL &= " SELECT " & lNewLineID & ", [LineID], [TextField1], [TextField2], [TextField3], [TextField4], [TextField5], [NumField1], [NumField2], [NumField3], [NumField4], [NumField5], [NumField6], [NumField7], [DocumentLineID] "
+                sSQL &= " FROM [FMS_PreInvoiceSublines] WHERE [PreInvoiceLineID] = " & typPreLine.ID
+                bOK = typConnection.dbcConnector.ExecTransaction(sSQL)
+                If Not bOK Then Exit For
+            Next
+            If Not bOK Then typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+        Catch ex As Exception
+            bOK = False
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return bOK
+    End Function
+
+    ''' <summary>
+    ''' Removes a pre-invoice with its lines and sublines.
+    ''' </summary>
+    Public Shared Function GetSQL_DeletePreInvoice(ByVal lPreInvoiceID As Long, ByVal typConnection As IConnectionVars) As String
+        Dim sSQL As String = " DELETE FROM [FMS_PreInvoiceSublines] WHERE [PreInvoiceLineID] IN (SELECT [ID] FROM [FMS_PreInvoiceLines] WHERE [PreInvoiceHeaderID] = " & lPreInvoiceID & ") " & vbNewLine
+        sSQL &= " DELETE FROM [FMS_PreInvoiceLines] WHERE [PreInvoiceHeaderID] = " & lPreInvoiceID & vbNewLine
+        sSQL &= " DELETE FROM [FMS_PreInvoiceHeader] WHERE [ID] = " & lPreInvoiceID & vbNewLine
+        Return sSQL
+    End Function
+
+    ''' <summary>
+    ''' The consignments a transport pre-invoice bills (its lines' NumField1) move to Invoiced
+    ''' against lInvoiceID (bInvoiced), or back to PreInvoice without an invoice.
+    ''' </summary>
+    Public Shared Function GetSQL_UpdateTMSDocumentStatus(ByVal lPreInvoiceID As Long, ByVal bInvoiced As Boolean, ByVal lInvoiceID As Long, ByVal typConnection As IConnectionVars) As String
+        Dim eStatus As eConsignFinStatus = If(bInvoiced, eConsignFinStatus.Invoiced, eConsignFinStatus.PreInvoice)
+        Dim lStatusID As Long = clsParamVar.GetID(typConnection, "CONSIGN_FIN_STATUS", CInt(eStatus), ReturnTypes.NumField1, False)
+        Return " UPDATE [TMS_Consignment] SET [FinancialStatusID] = " & lStatusID & ", [InvoiceID] = " & If(bInvoiced, lInvoiceID, 0) &
+               " WHERE [ID] IN (SELECT CAST([NumField1] AS BIGINT) FROM [FMS_PreInvoiceLines] WHERE [PreInvoiceHeaderID] = " & lPreInvoiceID & ") " & vbNewLine
+    End Function
+
+    ''' <summary>
+    ''' The warehouse documents a pre-invoice bills (its lines' NumField1; NumField7 says which kind,
+    ''' clsEnums.enumInvLineTypes) take the financial status eStatus: customer orders, service
+    ''' charges and credits.
+    ''' </summary>
+    Private Shared Function GetSQL_UpdateWMSStatus(ByVal lPreInvoiceID As Long, ByVal eStatus As eCustOrdFinancialStatus, ByVal typConnection As IConnectionVars) As String
+        Dim sDocuments As String = "(SELECT CAST([NumField1] AS BIGINT) FROM [FMS_PreInvoiceLines] WHERE [PreInvoiceHeaderID] = " & lPreInvoiceID & " AND [NumField7] = {0})"
+        Dim lOrderStatusID As Long = clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_FINANCIAL_STATUS", CInt(eStatus), ReturnTypes.NumField1, False)
+        Dim lChargeStatusID As Long
+        Select Case eStatus
+            Case eCustOrdFinancialStatus.Invoiced
+                lChargeStatusID = clsWMS_Variables._lServChargeFinStatusID_Invoiced
+            Case eCustOrdFinancialStatus.PreInvoice
+                lChargeStatusID = clsWMS_Variables._lServChargeFinStatusID_PreInvoice
+            Case Else
+                lChargeStatusID = clsWMS_Variables._lServChargeFinStatusID_ReadyForInvoice
+        End Select
+        Dim sSQL As String = " UPDATE [CustomerOrder] SET [FinancialStatusID] = " & lOrderStatusID & " WHERE [ID] IN " & String.Format(sDocuments, CInt(clsEnums.enumInvLineTypes.CustomerOrderSalesInvoice)) & vbNewLine
+        sSQL &= " UPDATE [WMS_ServiceCharge] SET [StatusID] = " & lChargeStatusID & " WHERE [ID] IN " & String.Format(sDocuments, CInt(clsEnums.enumInvLineTypes.WMS_ServiceChargeInvoice)) & vbNewLine
+        Return sSQL
+    End Function
+
+    ''' <summary>
+    ''' For a consolidated pre-invoice: see GetSQL_UpdateWMSStatus; the service charges it bills are
+    ''' also linked to the invoice.
+    ''' </summary>
+    Public Shared Function GetSQL_UpdateWMSStatusConsolidated(ByVal lPreInvoiceID As Long, ByVal eStatus As eCustOrdFinancialStatus, ByVal lInvoiceID As Long, ByVal typConnection As IConnectionVars) As String
+        Return GetSQL_UpdateWMSStatus(lPreInvoiceID, eStatus, typConnection) &
+               " UPDATE [WMS_ServiceCharge] SET [InvoiceID] = " & lInvoiceID & " WHERE [ID] IN (SELECT CAST([NumField1] AS BIGINT) FROM [FMS_PreInvoiceLines] WHERE [PreInvoiceHeaderID] = " & lPreInvoiceID &
+               " AND [NumField7] = " & CInt(clsEnums.enumInvLineTypes.WMS_ServiceChargeInvoice) & ") " & vbNewLine
+    End Function
+
+    ''' <summary>
+    ''' For a pre-invoice of single documents: see GetSQL_UpdateWMSStatusConsolidated.
+    ''' </summary>
+    Public Shared Function GetSQL_UpdateWMSStatusDetail(ByVal lPreInvoiceID As Long, ByVal eStatus As eCustOrdFinancialStatus, ByVal lInvoiceID As Long, ByVal typConnection As IConnectionVars) As String
+        Return GetSQL_UpdateWMSStatusConsolidated(lPreInvoiceID, eStatus, lInvoiceID, typConnection)
+    End Function
+
+#End Region
+
+#Region "Admin fee and minimum charge"
+
+    ''' <summary>
+    ''' The debtor's fee of kind iFeeType (1 transport admin fee, 2 warehouse admin fee, 3 invoice
+    ''' minimum) in force at dteDate ([DebtorInvoiceFee]: the latest EffectiveDate on or before it).
+    ''' False when the debtor has none.
+    ''' </summary>
+    Private Shared Function GetDebtorInvoiceFee(ByVal lDebtorID As Long, ByVal dteDate As Date, ByVal iFeeType As Integer, ByRef decAmount As Decimal, ByRef eCalcType As enumValueAddCalcType,
+                                                ByRef sDescription As String, ByRef lChargeTypeID As Long, ByVal typConnection As IConnectionVars) As Boolean
+        Try
+            Dim sSQL As String = " SELECT TOP 1 [Amount], [CalcType], [Description], [ChargeTypeID] FROM [DebtorInvoiceFee] "
+            sSQL &= " WHERE [DebtorID] = " & lDebtorID & " AND [FeeType] = " & iFeeType & " AND [EffectiveDate] <= " & typConnection.dbcConnector.Date2SQL(dteDate)
+            sSQL &= " ORDER BY [EffectiveDate] DESC "
+            Dim dtsFee As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+            Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsFee)
+                Case TrueFalseErrorType.False
+                    With dtsFee.Tables(0).Rows(0)
+                        decAmount = CDec(.Item("Amount"))
+                        eCalcType = CType(CInt(.Item("CalcType")), enumValueAddCalcType)
+                        sDescription = .Item("Description").ToString
+                        lChargeTypeID = CLng(Val(.Item("ChargeTypeID").ToString))
+                    End With
+                    Return decAmount <> 0
+                Case TrueFalseErrorType.Error
+                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+            End Select
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' The transport invoice admin fee of the debtor at dteDate: its amount, how it is worked out
+    ''' and the line text.
+    ''' </summary>
+    Public Shared Function GetDebtorTMSInvoiceAdminFee(ByVal lDebtorID As Long, ByVal dteDate As Date, ByRef decAdminFee As Decimal, ByRef eCalcType As enumValueAddCalcType, ByRef sLineDesc As String, ByVal typConnection As IConnectionVars) As Boolean
+        Return GetDebtorInvoiceFee(lDebtorID, dteDate, 1, decAdminFee, eCalcType, sLineDesc, 0, typConnection)
+    End Function
+
+    ''' <summary>
+    ''' The warehouse invoice admin fee of the debtor at dteDate, with the service charge type it is
+    ''' charged under.
+    ''' </summary>
+    Public Shared Function GetDebtorWMSInvoiceAdminFee(ByVal lDebtorID As Long, ByVal dteDate As Date, ByRef decAdminFee As Decimal, ByRef eCalcType As enumValueAddCalcType, ByVal typConnection As IConnectionVars, ByRef lAdminFeeTypeID As Long) As Boolean
+        Return GetDebtorInvoiceFee(lDebtorID, dteDate, 2, decAdminFee, eCalcType, "", lAdminFeeTypeID, typConnection)
+    End Function
+
+    ''' <summary>
+    ''' The least an invoice of the debtor dated dteDate may come to before tax.
+    ''' </summary>
+    Public Shared Function GetDebtorInvoiceMinimum(ByVal lDebtorID As Long, ByVal dteDate As Date, ByRef decMinimum As Decimal, ByVal typConnection As IConnectionVars) As Boolean
+        Return GetDebtorInvoiceFee(lDebtorID, dteDate, 3, decMinimum, enumValueAddCalcType.Undefined, "", 0, typConnection)
+    End Function
+
+    ''' <summary>
+    ''' Raises an invoice to its minimum: InvoiceMinimum takes the shortfall (decMinimum less
+    ''' SubTotal and TotalExtras), the subtotal and total grow by it and, on an invoice that carries
+    ''' tax, the tax by the shortfall at decTaxRate percent. Empty when there is no shortfall.
+    ''' </summary>
+    Public Shared Function GetSQL_UpdateInvoiceMinimum(ByVal lInvoiceID As Long, ByVal lDebtorID As Long, ByVal decMinimum As Decimal, ByVal decTaxRate As Decimal, ByVal typConnection As IConnectionVars) As String
+        Try
+            Dim typInvoice As cls_FMS_InvoiceHeader = clsInvoiceHeader.GetFMS_InvoiceHeader(lInvoiceID, typConnection)
+            Dim decShortfall As Decimal = decMinimum - CDec(typInvoice.SubTotal) - CDec(typInvoice.TotalExtras)
+            If typInvoice.ID = 0 OrElse typInvoice.CustID <> lDebtorID OrElse decShortfall <= 0 Then Return ""
+            Dim decTax As Decimal = If(typInvoice.TotalTax = 0, 0D, gcmlFunction.RoundNumber(decShortfall * decTaxRate / 100, 2))
+            Dim sSQL As String = " UPDATE [FMS_InvoiceHeader] SET [InvoiceMinimum] = " & CStr(decShortfall)
+            sSQL &= ", [SubTotal] = [SubTotal] + " & CStr(decShortfall)
+            sSQL &= ", [TotalTax] = [TotalTax] + " & CStr(decTax)
+            sSQL &= ", [TotalAmount] = [TotalAmount] + " & CStr(decShortfall + decTax)
+            sSQL &= " WHERE [ID] = " & lInvoiceID & vbNewLine
+            Return sSQL
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return ""
+    End Function
+
+#End Region
+
 End Class

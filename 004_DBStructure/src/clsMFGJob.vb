@@ -645,26 +645,66 @@ Partial Public Class clsMFGJob
     End Sub
 
     ''' <summary>
-    ''' A field's value as SQL text: dates through Date2SQL (NULL when unset), texts through
-    ''' Str2SQL, enums and numbers as invariant numbers.
-    ''' </summary>
-    Private Function JobValueSQL(ByVal oValue As Object) As String
-        If oValue Is Nothing Then Return "NULL"
-        If TypeOf oValue Is Date Then Return If(CDate(oValue) = Date.MinValue, "NULL", _dbcConnector.Date2SQL(CDate(oValue)))
-        If TypeOf oValue Is String Then Return _dbcConnector.Str2SQL(CStr(oValue))
-        If TypeOf oValue Is [Enum] Then Return CLng(oValue).ToString
-        Return Convert.ToString(oValue, Globalization.CultureInfo.InvariantCulture)
-    End Function
-
-    ''' <summary>
     ''' The insert of a job header (read the new ID with dbcConnector.Identity).
     ''' </summary>
     Public Function GetSQL_Insert_MFG_Job(ByVal typMFG_Job As cls_MFG_Job) As String
         Dim sValues As New List(Of String)
         Try
-            For Each sColumn As String In _sJobColumns
-                sValues.Add(JobValueSQL(GetType(cls_MFG_Job).GetProperty(sColumn).GetValue(typMFG_Job)))
-            Next
+            sValues.Add(_dbcConnector.Str2SQL(typMFG_Job.JobNumber))
+            sValues.Add(Convert.ToString(typMFG_Job.ProductID, Globalization.CultureInfo.InvariantCulture))
+            sValues.Add(Convert.ToString(typMFG_Job.BOMID, Globalization.CultureInfo.InvariantCulture))
+            sValues.Add(Convert.ToString(typMFG_Job.RoutingID, Globalization.CultureInfo.InvariantCulture))
+            sValues.Add(Convert.ToString(typMFG_Job.SpecialJobFlag, Globalization.CultureInfo.InvariantCulture))
+            sValues.Add(Convert.ToString(typMFG_Job.Quantity, Globalization.CultureInfo.InvariantCulture))
+            sValues.Add(Convert.ToString(typMFG_Job.OriginalQuantity, Globalization.CultureInfo.InvariantCulture))
+            sValues.Add(If(typMFG_Job.DateEntered = Date.MinValue, "NULL", _dbcConnector.Date2SQL(typMFG_Job.DateEntered)))
+            sValues.Add(If(typMFG_Job.JobDate = Date.MinValue, "NULL", _dbcConnector.Date2SQL(typMFG_Job.JobDate)))
+            sValues.Add(If(typMFG_Job.DateRequired = Date.MinValue, "NULL", _dbcConnector.Date2SQL(typMFG_Job.DateRequired)))
+            sValues.Add(If(typMFG_Job.ScheduledStartDate = Date.MinValue, "NULL", _dbcConnector.Date2SQL(typMFG_Job.ScheduledStartDate)))
+            sValues.Add(If(typMFG_Job.ScheduledFinishDate = Date.MinValue, "NULL", _dbcConnector.Date2SQL(typMFG_Job.ScheduledFinishDate)))
+            sValues.Add(If(typMFG_Job.DateCompleted = Date.MinValue, "NULL", _dbcConnector.Date2SQL(typMFG_Job.DateCompleted)))
+            sValues.Add(Convert.ToString(typMFG_Job.WarehouseID, Globalization.CultureInfo.InvariantCulture))
+            sValues.Add(Convert.ToString(typMFG_Job.FGWarehouseID, Globalization.CultureInfo.InvariantCulture))
+            sValues.Add(Convert.ToString(typMFG_Job.BudgetHours, Globalization.CultureInfo.InvariantCulture))
+            sValues.Add(Convert.ToString(typMFG_Job.BudgetAmount, Globalization.CultureInfo.InvariantCulture))
+            sValues.Add(Convert.ToString(typMFG_Job.ActualHours, Globalization.CultureInfo.InvariantCulture))
+            sValues.Add(Convert.ToString(typMFG_Job.ActualHoursEntered, Globalization.CultureInfo.InvariantCulture))
+            sValues.Add(Convert.ToString(typMFG_Job.LabourRate, Globalization.CultureInfo.InvariantCulture))
+            sValues.Add(Convert.ToString(typMFG_Job.ActualAmount, Globalization.CultureInfo.InvariantCulture))
+            sValues.Add(Convert.ToString(typMFG_Job.StatusID, Globalization.CultureInfo.InvariantCulture))
+            sValues.Add(CInt(typMFG_Job.DebitMaterial).ToString)
+            sValues.Add(CInt(typMFG_Job.CreditFinishedGoods).ToString)
+            sValues.Add(If(typMFG_Job.LastUpdated = Date.MinValue, "NULL", _dbcConnector.Date2SQL(typMFG_Job.LastUpdated)))
+            sValues.Add(Convert.ToString(typMFG_Job.LastUserID, Globalization.CultureInfo.InvariantCulture))
+            sValues.Add(Convert.ToString(typMFG_Job.EnteredByID, Globalization.CultureInfo.InvariantCulture))
+            sValues.Add(Convert.ToString(typMFG_Job.OutstandingQuantity, Globalization.CultureInfo.InvariantCulture))
+            sValues.Add(Convert.ToString(typMFG_Job.CompletedQuantity, Globalization.CultureInfo.InvariantCulture))
+            sValues.Add(Convert.ToString(typMFG_Job.RunNumber, Globalization.CultureInfo.InvariantCulture))
+            sValues.Add(_dbcConnector.Str2SQL(typMFG_Job.RunReference))
+            sValues.Add(_dbcConnector.Str2SQL(typMFG_Job.Drawing))
+            sValues.Add(_dbcConnector.Str2SQL(typMFG_Job.Notes))
+            sValues.Add(Convert.ToString(typMFG_Job.PrintVersion, Globalization.CultureInfo.InvariantCulture))
+            sValues.Add(Convert.ToString(typMFG_Job.SalesOrderLineID, Globalization.CultureInfo.InvariantCulture))
+            sValues.Add(Convert.ToString(typMFG_Job.TotalLabourCost, Globalization.CultureInfo.InvariantCulture))
+            sValues.Add(Convert.ToString(typMFG_Job.TotalOverheadCost, Globalization.CultureInfo.InvariantCulture))
+            sValues.Add(Convert.ToString(typMFG_Job.TotalMaterialCost, Globalization.CultureInfo.InvariantCulture))
+            sValues.Add(Convert.ToString(typMFG_Job.TotalExternalProcCost, Globalization.CultureInfo.InvariantCulture))
+            sValues.Add(If(typMFG_Job.LastCompletionDate = Date.MinValue, "NULL", _dbcConnector.Date2SQL(typMFG_Job.LastCompletionDate)))
+            sValues.Add(Convert.ToString(typMFG_Job.ActivePickJobID, Globalization.CultureInfo.InvariantCulture))
+            sValues.Add(Convert.ToString(typMFG_Job.PickedQty, Globalization.CultureInfo.InvariantCulture))
+            sValues.Add(Convert.ToString(typMFG_Job.WorkCentreID, Globalization.CultureInfo.InvariantCulture))
+            sValues.Add(Convert.ToString(typMFG_Job.ParentJobID, Globalization.CultureInfo.InvariantCulture))
+            sValues.Add(Convert.ToString(typMFG_Job.TopMostJobID, Globalization.CultureInfo.InvariantCulture))
+            sValues.Add(Convert.ToString(typMFG_Job.ChassisID, Globalization.CultureInfo.InvariantCulture))
+            sValues.Add(Convert.ToString(typMFG_Job.ExternalJobID, Globalization.CultureInfo.InvariantCulture))
+            sValues.Add(Convert.ToString(typMFG_Job.RequestCompletion, Globalization.CultureInfo.InvariantCulture))
+            sValues.Add(If(typMFG_Job.RequestCompletionDate = Date.MinValue, "NULL", _dbcConnector.Date2SQL(typMFG_Job.RequestCompletionDate)))
+            sValues.Add(Convert.ToString(typMFG_Job.RequestCompletionUserID, Globalization.CultureInfo.InvariantCulture))
+            sValues.Add(CInt(typMFG_Job.UseParentWorkCentre).ToString)
+            sValues.Add(CInt(typMFG_Job.RequireDateRecalc).ToString)
+            sValues.Add(CInt(typMFG_Job.IsRunReleased).ToString)
+            sValues.Add(Convert.ToString(typMFG_Job.ProductionSequence, Globalization.CultureInfo.InvariantCulture))
+            sValues.Add(Convert.ToString(typMFG_Job.RunJobSequence, Globalization.CultureInfo.InvariantCulture))
             Return " INSERT INTO [MFG_Job] ([" & String.Join("], [", _sJobColumns) & "]) VALUES (" & String.Join(", ", sValues) & ") "
         Catch ex As Exception
             _chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
@@ -702,15 +742,61 @@ Partial Public Class clsMFGJob
                 Case TrueFalseErrorType.False
                     Dim dtrRow As DataRow = dtsDataset.Tables(0).Rows(0)
                     typJob.ID = CLng(dtrRow("ID"))
-                    For Each sColumn As String In _sJobColumns
-                        If Not dtrRow.Table.Columns.Contains(sColumn) OrElse IsDBNull(dtrRow(sColumn)) Then Continue For
-                        Dim prpField As System.Reflection.PropertyInfo = GetType(cls_MFG_Job).GetProperty(sColumn)
-                        If prpField.PropertyType.IsEnum Then
-                            prpField.SetValue(typJob, [Enum].ToObject(prpField.PropertyType, CInt(dtrRow(sColumn))))
-                        Else
-                            prpField.SetValue(typJob, Convert.ChangeType(dtrRow(sColumn), prpField.PropertyType, Globalization.CultureInfo.InvariantCulture))
-                        End If
-                    Next
+                    typJob.JobNumber = dtrRow("JobNumber").ToString
+                    If Not IsDBNull(dtrRow("ProductID")) Then typJob.ProductID = CLng(dtrRow("ProductID"))
+                    If Not IsDBNull(dtrRow("BOMID")) Then typJob.BOMID = CLng(dtrRow("BOMID"))
+                    If Not IsDBNull(dtrRow("RoutingID")) Then typJob.RoutingID = CLng(dtrRow("RoutingID"))
+                    If Not IsDBNull(dtrRow("SpecialJobFlag")) Then typJob.SpecialJobFlag = CInt(dtrRow("SpecialJobFlag"))
+                    If Not IsDBNull(dtrRow("Quantity")) Then typJob.Quantity = CDbl(dtrRow("Quantity"))
+                    If Not IsDBNull(dtrRow("OriginalQuantity")) Then typJob.OriginalQuantity = CDbl(dtrRow("OriginalQuantity"))
+                    If Not IsDBNull(dtrRow("DateEntered")) Then typJob.DateEntered = CDate(dtrRow("DateEntered"))
+                    If Not IsDBNull(dtrRow("JobDate")) Then typJob.JobDate = CDate(dtrRow("JobDate"))
+                    If Not IsDBNull(dtrRow("DateRequired")) Then typJob.DateRequired = CDate(dtrRow("DateRequired"))
+                    If Not IsDBNull(dtrRow("ScheduledStartDate")) Then typJob.ScheduledStartDate = CDate(dtrRow("ScheduledStartDate"))
+                    If Not IsDBNull(dtrRow("ScheduledFinishDate")) Then typJob.ScheduledFinishDate = CDate(dtrRow("ScheduledFinishDate"))
+                    If Not IsDBNull(dtrRow("DateCompleted")) Then typJob.DateCompleted = CDate(dtrRow("DateCompleted"))
+                    If Not IsDBNull(dtrRow("WarehouseID")) Then typJob.WarehouseID = CLng(dtrRow("WarehouseID"))
+                    If Not IsDBNull(dtrRow("FGWarehouseID")) Then typJob.FGWarehouseID = CLng(dtrRow("FGWarehouseID"))
+                    If Not IsDBNull(dtrRow("BudgetHours")) Then typJob.BudgetHours = CDbl(dtrRow("BudgetHours"))
+                    If Not IsDBNull(dtrRow("BudgetAmount")) Then typJob.BudgetAmount = CDbl(dtrRow("BudgetAmount"))
+                    If Not IsDBNull(dtrRow("ActualHours")) Then typJob.ActualHours = CDbl(dtrRow("ActualHours"))
+                    If Not IsDBNull(dtrRow("ActualHoursEntered")) Then typJob.ActualHoursEntered = CDbl(dtrRow("ActualHoursEntered"))
+                    If Not IsDBNull(dtrRow("LabourRate")) Then typJob.LabourRate = CDbl(dtrRow("LabourRate"))
+                    If Not IsDBNull(dtrRow("ActualAmount")) Then typJob.ActualAmount = CDbl(dtrRow("ActualAmount"))
+                    If Not IsDBNull(dtrRow("StatusID")) Then typJob.StatusID = CLng(dtrRow("StatusID"))
+                    If Not IsDBNull(dtrRow("DebitMaterial")) Then typJob.DebitMaterial = CType(CInt(dtrRow("DebitMaterial")), YesNoType)
+                    If Not IsDBNull(dtrRow("CreditFinishedGoods")) Then typJob.CreditFinishedGoods = CType(CInt(dtrRow("CreditFinishedGoods")), YesNoType)
+                    If Not IsDBNull(dtrRow("LastUpdated")) Then typJob.LastUpdated = CDate(dtrRow("LastUpdated"))
+                    If Not IsDBNull(dtrRow("LastUserID")) Then typJob.LastUserID = CLng(dtrRow("LastUserID"))
+                    If Not IsDBNull(dtrRow("EnteredByID")) Then typJob.EnteredByID = CLng(dtrRow("EnteredByID"))
+                    If Not IsDBNull(dtrRow("OutstandingQuantity")) Then typJob.OutstandingQuantity = CDbl(dtrRow("OutstandingQuantity"))
+                    If Not IsDBNull(dtrRow("CompletedQuantity")) Then typJob.CompletedQuantity = CDbl(dtrRow("CompletedQuantity"))
+                    If Not IsDBNull(dtrRow("RunNumber")) Then typJob.RunNumber = CInt(dtrRow("RunNumber"))
+                    typJob.RunReference = dtrRow("RunReference").ToString
+                    typJob.Drawing = dtrRow("Drawing").ToString
+                    typJob.Notes = dtrRow("Notes").ToString
+                    If Not IsDBNull(dtrRow("PrintVersion")) Then typJob.PrintVersion = CInt(dtrRow("PrintVersion"))
+                    If Not IsDBNull(dtrRow("SalesOrderLineID")) Then typJob.SalesOrderLineID = CLng(dtrRow("SalesOrderLineID"))
+                    If Not IsDBNull(dtrRow("TotalLabourCost")) Then typJob.TotalLabourCost = CDbl(dtrRow("TotalLabourCost"))
+                    If Not IsDBNull(dtrRow("TotalOverheadCost")) Then typJob.TotalOverheadCost = CDbl(dtrRow("TotalOverheadCost"))
+                    If Not IsDBNull(dtrRow("TotalMaterialCost")) Then typJob.TotalMaterialCost = CDbl(dtrRow("TotalMaterialCost"))
+                    If Not IsDBNull(dtrRow("TotalExternalProcCost")) Then typJob.TotalExternalProcCost = CDbl(dtrRow("TotalExternalProcCost"))
+                    If Not IsDBNull(dtrRow("LastCompletionDate")) Then typJob.LastCompletionDate = CDate(dtrRow("LastCompletionDate"))
+                    If Not IsDBNull(dtrRow("ActivePickJobID")) Then typJob.ActivePickJobID = CLng(dtrRow("ActivePickJobID"))
+                    If Not IsDBNull(dtrRow("PickedQty")) Then typJob.PickedQty = CDbl(dtrRow("PickedQty"))
+                    If Not IsDBNull(dtrRow("WorkCentreID")) Then typJob.WorkCentreID = CLng(dtrRow("WorkCentreID"))
+                    If Not IsDBNull(dtrRow("ParentJobID")) Then typJob.ParentJobID = CLng(dtrRow("ParentJobID"))
+                    If Not IsDBNull(dtrRow("TopMostJobID")) Then typJob.TopMostJobID = CLng(dtrRow("TopMostJobID"))
+                    If Not IsDBNull(dtrRow("ChassisID")) Then typJob.ChassisID = CLng(dtrRow("ChassisID"))
+                    If Not IsDBNull(dtrRow("ExternalJobID")) Then typJob.ExternalJobID = CLng(dtrRow("ExternalJobID"))
+                    If Not IsDBNull(dtrRow("RequestCompletion")) Then typJob.RequestCompletion = CInt(dtrRow("RequestCompletion"))
+                    If Not IsDBNull(dtrRow("RequestCompletionDate")) Then typJob.RequestCompletionDate = CDate(dtrRow("RequestCompletionDate"))
+                    If Not IsDBNull(dtrRow("RequestCompletionUserID")) Then typJob.RequestCompletionUserID = CLng(dtrRow("RequestCompletionUserID"))
+                    If Not IsDBNull(dtrRow("UseParentWorkCentre")) Then typJob.UseParentWorkCentre = CType(CInt(dtrRow("UseParentWorkCentre")), YesNoType)
+                    If Not IsDBNull(dtrRow("RequireDateRecalc")) Then typJob.RequireDateRecalc = CType(CInt(dtrRow("RequireDateRecalc")), YesNoType)
+                    If Not IsDBNull(dtrRow("IsRunReleased")) Then typJob.IsRunReleased = CType(CInt(dtrRow("IsRunReleased")), YesNoType)
+                    If Not IsDBNull(dtrRow("ProductionSequence")) Then typJob.ProductionSequence = CLng(dtrRow("ProductionSequence"))
+                    If Not IsDBNull(dtrRow("RunJobSequence")) Then typJob.RunJobSequence = CLng(dtrRow("RunJobSequence"))
                     If Not bHeaderOnly Then
                         Dim dtsProcesses As DataSet = _dbcConnector.GetDataSet(" SELECT * FROM [MFG_JobProcess] WHERE [JobID] = " & typJob.ID & " ORDER BY [SortingPosition], [ID] ")
                         Dim lstProcesses As New List(Of cls_MFG_BOMProcess)
@@ -824,5 +910,100 @@ Partial Public Class clsMFGJob
     End Function
 
 #End Region
+
+    ''' <summary>
+    ''' Saves a job being completed in its own transaction (SaveJobData with the committed stock
+    ''' moved). The completion has checked the stock beforehand (MFGJobNegativeStock), so the stock
+    ''' levels may go below zero here. bSaveWarehouseID, bSavePartsUsedWarehouse and bFromGovern say
+    ''' where the call comes from; the saving is the same for all.
+    ''' </summary>
+    Public Function UpdateMFG_Job(ByVal typMfgJob As cls_MFG_Job, ByVal bSaveWarehouseID As Boolean, ByVal dtsVarAllocate As DataSet, ByVal dtvParts As DataView,
+                                  ByVal dtvCompleteJob As DataView, ByVal bSavePartsUsedWarehouse As Boolean, ByVal bFromGovern As Boolean) As Boolean
+        Dim bOK As Boolean = False
+        Try
+            Dim bIsComplete As Boolean = typMfgJob.OutstandingQuantity <= 0 AndAlso typMfgJob.CompletedQuantity >= typMfgJob.Quantity
+            If Not _dbcConnector.BeginTransaction() Then Return False
+            bOK = SaveJobData(typMfgJob, True, dtsVarAllocate, dtvParts, dtvCompleteJob, bIsComplete, True)
+            If bOK Then
+                bOK = _dbcConnector.CommitTransaction()
+            Else
+                _dbcConnector.RollbackTransaction()
+            End If
+        Catch ex As Exception
+            bOK = False
+            _dbcConnector.RollbackTransaction()
+            _chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return bOK
+    End Function
+
+    ''' <summary>
+    ''' The jobs for the sub-assemblies of a job: one for each process line under lParentProcessID
+    ''' (0 = the top of the parts list) that is made from a BOM of its own (OtherBOMID) and not
+    ''' taken whole from stock (DebitAssemblyOnly). Each sub-job makes the line's quantity for the
+    ''' job's quantity, in the job's warehouses and status, at level iLevel + 1, with its BOM's
+    ''' parts list. bUseRootOffsetDays starts every sub-job on the top job's dates.
+    ''' </summary>
+    Public Function GetSubJobs(ByVal typMFG_Job As cls_MFG_Job, ByVal iLevel As Integer, ByVal typConnection As IConnectionVars, ByVal lParentProcessID As Long,
+                               ByVal bUseRootOffsetDays As Boolean, ByVal typProcesses() As cls_MFG_BOMProcess) As List(Of cls_MFG_Job)
+        Dim lstSubJobs As New List(Of cls_MFG_Job)
+        Try
+            If typProcesses Is Nothing Then Return lstSubJobs
+            For Each typProcess As cls_MFG_BOMProcess In typProcesses
+                If typProcess Is Nothing OrElse typProcess.ParentID <> lParentProcessID Then Continue For
+                If typProcess.OtherBOMID <= 0 OrElse typProcess.DebitAssemblyOnly = YesNoType.Yes Then Continue For
+                Dim lMaxPosition As Long = 0
+                Dim typSubJob As New cls_MFG_Job
+                With typSubJob
+                    .ProductID = typProcess.ProductID
+                    .BOMID = typProcess.OtherBOMID
+                    .BOMDetails = clsBOM.GetBOMHeader(typProcess.OtherBOMID, typConnection)
+                    Dim dtsProcesses As DataSet = clsBOMProcess.GetBOMProcesses(typProcess.OtherBOMID, lMaxPosition, False, typConnection)
+                    Dim lstProcesses As New List(Of cls_MFG_BOMProcess)
+                    If _dbcConnector.DatasetIsEmpty(dtsProcesses) = TrueFalseErrorType.False Then
+                        For iRow As Integer = 0 To dtsProcesses.Tables(0).Rows.Count - 1
+                            lstProcesses.Add(clsBOMProcess.Populate_MFG_BOMProcess(dtsProcesses, typConnection, iRow))
+                        Next
+                    End If
+                    .Processes = lstProcesses.ToArray
+                    .Quantity = typProcess.Quantity * typMFG_Job.Quantity
+                    .OriginalQuantity = .Quantity
+                    .OutstandingQuantity = .Quantity
+                    .WarehouseID = typMFG_Job.WarehouseID
+                    .FGWarehouseID = typMFG_Job.WarehouseID
+                    .StatusID = typMFG_Job.StatusID
+                    .DateEntered = Now
+                    .JobDate = typMFG_Job.JobDate
+                    .DateRequired = If(bUseRootOffsetDays, typMFG_Job.DateRequired, typMFG_Job.ScheduledStartDate)
+                    .ScheduledStartDate = typMFG_Job.ScheduledStartDate
+                    .ScheduledFinishDate = If(bUseRootOffsetDays, typMFG_Job.ScheduledFinishDate, typMFG_Job.ScheduledStartDate)
+                    .WorkCentreID = If(typProcess.WorkCentreID > 0, typProcess.WorkCentreID, GetJobWorkCentreID(typConnection, typProcess.OtherBOMID, typMFG_Job.WorkCentreID))
+                    .SalesOrderLineID = typMFG_Job.SalesOrderLineID
+                    .EnteredByID = _chlHandler.UserID
+                    ._iLevel = iLevel + 1
+                    ._CreateAllLevels = typMFG_Job._CreateAllLevels
+                    ._UseExistingStock = typMFG_Job._UseExistingStock
+                End With
+                lstSubJobs.Add(typSubJob)
+            Next
+        Catch ex As Exception
+            _chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return lstSubJobs
+    End Function
+
+    ''' <summary>
+    ''' The work centre of a BOM's routing (the first routing of the BOM that names one), else
+    ''' lDefaultWorkCentreID.
+    ''' </summary>
+    Public Shared Function GetJobWorkCentreID(ByVal typConnection As IConnectionVars, ByVal lBOMID As Long, ByVal lDefaultWorkCentreID As Long) As Long
+        Try
+            Dim dtsRouting As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT TOP 1 [WorkCentreID] FROM [MFG_RoutingDetail] WHERE [BOMID] = " & lBOMID & " AND [WorkCentreID] > 0 ORDER BY [ID] ")
+            If typConnection.dbcConnector.DatasetIsEmpty(dtsRouting) = TrueFalseErrorType.False Then Return CLng(dtsRouting.Tables(0).Rows(0)("WorkCentreID"))
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return lDefaultWorkCentreID
+    End Function
 
 End Class

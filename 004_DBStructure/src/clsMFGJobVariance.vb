@@ -36,11 +36,31 @@ Public Class clsMFGJobVariance
                 Case TrueFalseErrorType.False
                     For Each dtrRow As DataRow In dtsDataset.Tables(0).Rows
                         Dim typLine As New cls_MFG_JobVariance
-                        For Each dtcColumn As DataColumn In dtrRow.Table.Columns
-                            Dim prpField As System.Reflection.PropertyInfo = GetType(cls_MFG_JobVariance).GetProperty(dtcColumn.ColumnName)
-                            If prpField Is Nothing OrElse IsDBNull(dtrRow(dtcColumn)) Then Continue For
-                            prpField.SetValue(typLine, Convert.ChangeType(dtrRow(dtcColumn), prpField.PropertyType, Globalization.CultureInfo.InvariantCulture))
-                        Next
+                        If Not IsDBNull(dtrRow("ID")) Then typLine.ID = CLng(dtrRow("ID"))
+                        If Not IsDBNull(dtrRow("JobID")) Then typLine.JobID = CLng(dtrRow("JobID"))
+                        If Not IsDBNull(dtrRow("ProductID")) Then typLine.ProductID = CLng(dtrRow("ProductID"))
+                        If Not IsDBNull(dtrRow("NewProductID")) Then typLine.NewProductID = CLng(dtrRow("NewProductID"))
+                        If Not IsDBNull(dtrRow("DateChanged")) Then typLine.DateChanged = CDate(dtrRow("DateChanged"))
+                        If Not IsDBNull(dtrRow("Quantity")) Then typLine.Quantity = CDbl(dtrRow("Quantity"))
+                        If Not IsDBNull(dtrRow("ReasonID")) Then typLine.ReasonID = CLng(dtrRow("ReasonID"))
+                        typLine.ReasonDesc = dtrRow("ReasonDesc").ToString
+                        If Not IsDBNull(dtrRow("NewQuantity")) Then typLine.NewQuantity = CDbl(dtrRow("NewQuantity"))
+                        If Not IsDBNull(dtrRow("DateRequired")) Then typLine.DateRequired = CDate(dtrRow("DateRequired"))
+                        If Not IsDBNull(dtrRow("UserID")) Then typLine.UserID = CLng(dtrRow("UserID"))
+                        If Not IsDBNull(dtrRow("EmployeeID")) Then typLine.EmployeeID = CLng(dtrRow("EmployeeID"))
+                        If Not IsDBNull(dtrRow("PrintVersion")) Then typLine.PrintVersion = CInt(dtrRow("PrintVersion"))
+                        If Not IsDBNull(dtrRow("VariationType")) Then typLine.VariationType = CInt(dtrRow("VariationType"))
+                        If Not IsDBNull(dtrRow("AmountAllocated")) Then typLine.AmountAllocated = CDbl(dtrRow("AmountAllocated"))
+                        typLine._ProductCode = dtrRow("_ProductCode").ToString
+                        typLine._ProductDesc = dtrRow("_ProductDesc").ToString
+                        If Not IsDBNull(dtrRow("_UOMID")) Then typLine._UOMID = CLng(dtrRow("_UOMID"))
+                        If Not IsDBNull(dtrRow("_MakeItem")) Then typLine._MakeItem = CInt(dtrRow("_MakeItem"))
+                        If Not IsDBNull(dtrRow("_NonInventoryItem")) Then typLine._NonInventoryItem = CInt(dtrRow("_NonInventoryItem"))
+                        typLine._NewProductCode = dtrRow("_NewProductCode").ToString
+                        typLine._NewProductDesc = dtrRow("_NewProductDesc").ToString
+                        If Not IsDBNull(dtrRow("_NewUOMID")) Then typLine._NewUOMID = CLng(dtrRow("_NewUOMID"))
+                        If Not IsDBNull(dtrRow("_NewMakeItem")) Then typLine._NewMakeItem = CInt(dtrRow("_NewMakeItem"))
+                        If Not IsDBNull(dtrRow("_NewNonInventoryItem")) Then typLine._NewNonInventoryItem = CInt(dtrRow("_NewNonInventoryItem"))
                         lstLines.Add(typLine)
                     Next
             End Select
@@ -60,16 +80,20 @@ Public Class clsMFGJobVariance
             For Each typLine As cls_MFG_JobVariance In typMFGJob.VarianceLines
                 typLine.JobID = typMFGJob.ID
                 Dim lstValues As New List(Of String)
-                For Each sColumn As String In _sColumns
-                    Dim oValue As Object = GetType(cls_MFG_JobVariance).GetProperty(sColumn).GetValue(typLine)
-                    If TypeOf oValue Is Date Then
-                        lstValues.Add(If(CDate(oValue) = Date.MinValue, "NULL", _typConnection.dbcConnector.Date2SQL(CDate(oValue))))
-                    ElseIf TypeOf oValue Is String Then
-                        lstValues.Add(_typConnection.dbcConnector.Str2SQL(CStr(oValue)))
-                    Else
-                        lstValues.Add(Convert.ToString(oValue, Globalization.CultureInfo.InvariantCulture))
-                    End If
-                Next
+                lstValues.Add(Convert.ToString(typLine.JobID, Globalization.CultureInfo.InvariantCulture))
+                lstValues.Add(Convert.ToString(typLine.ProductID, Globalization.CultureInfo.InvariantCulture))
+                lstValues.Add(Convert.ToString(typLine.NewProductID, Globalization.CultureInfo.InvariantCulture))
+                lstValues.Add(If(typLine.DateChanged = Date.MinValue, "NULL", _typConnection.dbcConnector.Date2SQL(typLine.DateChanged)))
+                lstValues.Add(Convert.ToString(typLine.Quantity, Globalization.CultureInfo.InvariantCulture))
+                lstValues.Add(Convert.ToString(typLine.ReasonID, Globalization.CultureInfo.InvariantCulture))
+                lstValues.Add(_typConnection.dbcConnector.Str2SQL(typLine.ReasonDesc))
+                lstValues.Add(Convert.ToString(typLine.NewQuantity, Globalization.CultureInfo.InvariantCulture))
+                lstValues.Add(If(typLine.DateRequired = Date.MinValue, "NULL", _typConnection.dbcConnector.Date2SQL(typLine.DateRequired)))
+                lstValues.Add(Convert.ToString(typLine.UserID, Globalization.CultureInfo.InvariantCulture))
+                lstValues.Add(Convert.ToString(typLine.EmployeeID, Globalization.CultureInfo.InvariantCulture))
+                lstValues.Add(Convert.ToString(typLine.PrintVersion, Globalization.CultureInfo.InvariantCulture))
+                lstValues.Add(Convert.ToString(typLine.VariationType, Globalization.CultureInfo.InvariantCulture))
+                lstValues.Add(Convert.ToString(typLine.AmountAllocated, Globalization.CultureInfo.InvariantCulture))
                 If Not _typConnection.dbcConnector.ExecTransaction(" INSERT INTO [MFG_JobVariance] ([" & String.Join("], [", _sColumns) & "]) VALUES (" & String.Join(", ", lstValues) & ") ") Then Return False
             Next
             Return True

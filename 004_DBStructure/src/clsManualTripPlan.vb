@@ -689,8 +689,8 @@ Implements iGetDetails
             Dim sSQL As String = ""
             ' Activity IDs are resolved in two steps: the activity type code gives a parameter ID,
             ' which selects the activity parameter whose ID is matched against ActivityID.
-            Dim iPickupActivityID As Long = clsParamVar.GetID(typConnection, "TRIP_PLAN_ACTIVITY_TYPE", TripPlanActivityTypeVar.Pickup, ReturnTypes.Code, False)
-            Dim iDeliveryActivityID As Long = clsParamVar.GetID(typConnection, "TRIP_PLAN_ACTIVITY_TYPE", TripPlanActivityTypeVar.Delivery, ReturnTypes.Code, False)
+            Dim iPickupActivityID As Long = clsParamVar.GetID(typConnection, "TRIP_PLAN_ACTIVITY_TYPE", enumTripPlanActivityType.JobPickup, ReturnTypes.Code, False)
+            Dim iDeliveryActivityID As Long = clsParamVar.GetID(typConnection, "TRIP_PLAN_ACTIVITY_TYPE", enumTripPlanActivityType.JobDelivery, ReturnTypes.Code, False)
 
             Dim typPickupActivity As cls_Param = clsParamVar.GetClass(typConnection, "TRIP_PLAN_ACTIVITY", ReturnTypes.Code, iPickupActivityID, False)
             Dim typDeliveryActivity As cls_Param = clsParamVar.GetClass(typConnection, "TRIP_PLAN_ACTIVITY", ReturnTypes.Code, iDeliveryActivityID, False)

@@ -7,6 +7,7 @@ Imports LANTAVIA.Interfaces
 ''' holds, with the principal's own settings.
 ''' </summary>
 Public Class clsPrincipal
+    Implements AdvancedTextBox.iGetDetails
 
     Public Shared Function GetSQL_WMS_Principal(ByVal typConnection As IConnectionVars, Optional ByVal sCondition As String = "") As String
         Dim sSQL As String = ""
@@ -66,6 +67,46 @@ Public Class clsPrincipal
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try
         Return typPrincipal
+    End Function
+
+    ''' <summary>
+    ''' Looks up a principal for the advanced text boxes (iGetDetails): by its ID, or by its customer's
+    ''' number (code) or name (description). A code or description that matches more than one
+    ''' principal fills nothing and returns False.
+    ''' </summary>
+    Public Function GetDetails(ByRef lID As Long, ByRef sCode As String, ByRef sDescription As String,
+                               ByVal sSearch1 As String, ByVal sSearch2 As String, ByVal eSearch As AdvancedTextBox.eSearchField,
+                               ByVal chlHandler As CentralHandlerLibrary.Handler) As Boolean Implements AdvancedTextBox.iGetDetails.GetDetails
+        Try
+            Dim sSQL As String = " SELECT TOP 2 [WMS_Principal].[ID], [Debtor].[DebtorNo] AS [Code], [Debtor].[DebtorName] AS [Description] " &
+                                 " FROM [WMS_Principal] INNER JOIN [Debtor] ON [Debtor].[ID] = [WMS_Principal].[CustomerID] "
+            Select Case eSearch
+                Case AdvancedTextBox.eSearchField.ID
+                    sSQL &= " WHERE [WMS_Principal].[ID] = " & lID
+                Case AdvancedTextBox.eSearchField.Code
+                    sSQL &= " WHERE [Debtor].[DebtorNo] = " & chlHandler.DatabaseObject.Str2SQL(sCode)
+                Case AdvancedTextBox.eSearchField.Description
+                    sSQL &= " WHERE [Debtor].[DebtorName] = " & chlHandler.DatabaseObject.Str2SQL(sDescription)
+                Case Else
+                    Return False
+            End Select
+            Dim dtsDetails As DataSet = chlHandler.DatabaseObject.GetDataSet(sSQL)
+            Select Case chlHandler.DatabaseObject.DatasetIsEmpty(dtsDetails)
+                Case TrueFalseErrorType.Error
+                    chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, chlHandler.DatabaseObject.GetErrorException, MsgBoxStyle.Critical)
+                Case TrueFalseErrorType.False
+                    If dtsDetails.Tables(0).Rows.Count > 1 Then Return False
+                    With dtsDetails.Tables(0).Rows(0)
+                        lID = CLng(.Item("ID"))
+                        sCode = .Item("Code").ToString
+                        sDescription = .Item("Description").ToString
+                    End With
+                    Return True
+            End Select
+        Catch ex As Exception
+            chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return False
     End Function
 
 End Class

@@ -1092,7 +1092,8 @@ Public Class clsProdScheduleCalendar
             sSQL &= " ,Code "
             sSQL &= " ,Description "
             sSQL &= " ,RowBackColour "
-            sSQL &= " ,CASE WHEN NumField1 = " & LoadStatusType.Unscheduled & " THEN 0 ELSE NumField1 END AS NumField1 "
+            ' Cancelled (-1) is the one status below the label indices; it takes label 0.
+            sSQL &= " ,CASE WHEN NumField1 = " & CInt(eBatchCardStatus.Cancelled) & " THEN 0 ELSE NumField1 END AS NumField1 "
             sSQL &= " FROM Param WHERE Param = 'BATCH_CARD_STATUS'"
             sSQL &= " ORDER BY NumField1 "
 

@@ -228,6 +228,67 @@ Partial Public Class clsProduct
         Return typProduct
     End Function
 
+    ''' <summary>
+    ''' The products sCondition (its own WHERE / ORDER BY) selects; unless bProductOnly, each with its
+    ''' alternate units of measure. Empty on an error.
+    ''' </summary>
+    Public Shared Function GetProductList(ByVal typConnection As IConnectionVars, ByVal sCondition As String, Optional ByVal bGetImage As Boolean = False, Optional ByVal bProductOnly As Boolean = True) As List(Of cls_Product)
+        Dim lstProducts As New List(Of cls_Product)
+        Try
+            lstProducts = Populate_ProductList(typConnection, typConnection.dbcConnector.GetDataSet(GetSQL_Product(typConnection, sCondition, bGetImage)), 0, bGetImage)
+            If Not bProductOnly Then
+                For Each typProduct As cls_Product In lstProducts
+                    typProduct.AlternateUnitOfMeasures = clsProdAltUOM.GetProductUnitsOfMeasure(typConnection, " WHERE [ProductID] = " & typProduct.ID).ToArray
+                Next
+            End If
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return lstProducts
+    End Function
+
+    ''' <summary>
+    ''' Inserts the product (GetSQL_Insert_Product) and takes its new ID: with bGenerateCode its code
+    ''' is the next PRODUCT auto number, with bAutoIncrementFileMakerID its FileMaker ID the next one;
+    ''' imgProductImage (Nothing for none) is stored as its image. In the caller's open transaction
+    ''' when bWithinTxn. False on a failure.
+    ''' </summary>
+    Public Shared Function InsertProduct(ByVal typProduct As cls_Product, ByVal typConnection As IConnectionVars, Optional ByVal bWithinTxn As Boolean = False,
+                                         Optional ByVal imgProductImage As System.Drawing.Image = Nothing, Optional ByVal bAutoIncrementFileMakerID As Boolean = False,
+                                         Optional ByVal bGenerateCode As Boolean = False) As Boolean
+        Dim bOK As Boolean = False
+        Try
+            Dim htParameters As New Hashtable
+            Dim sImageName As String = "NULL"
+            If imgProductImage IsNot Nothing Then
+                Using stmImage As New System.IO.MemoryStream
+                    imgProductImage.Save(stmImage, System.Drawing.Imaging.ImageFormat.Png)
+                    htParameters("@ProductImage") = stmImage.ToArray
+                End Using
+                sImageName = "@ProductImage"
+            End If
+            Dim sProductCodeSQL As String = ""
+            If bGenerateCode Then sProductCodeSQL = " DECLARE @ProductCode nvarchar(50) " & vbNewLine & " SET @ProductCode = (" & clsCommonFunctions.GenerateNumber(typConnection, clsAutoNumber.Product) & ") "
+
+            If Not bWithinTxn Then typConnection.dbcConnector.BeginTransaction()
+            bOK = typConnection.dbcConnector.ExecTransaction(GetSQL_Insert_Product(typProduct, sImageName, bAutoIncrementFileMakerID, typConnection, sProductCodeSQL), htParameters)
+            If bOK Then typProduct.ID = typConnection.dbcConnector.Identity
+            If bOK AndAlso bGenerateCode Then
+                Dim dtsCode As DataSet = typConnection.dbcConnector.GetDataSet("SELECT [Code] FROM [Product] WHERE [ID] = " & typProduct.ID)
+                If typConnection.dbcConnector.DatasetIsEmpty(dtsCode) = TrueFalseErrorType.False Then typProduct.Code = dtsCode.Tables(0).Rows(0).Item(0).ToString
+            End If
+            If Not bWithinTxn Then
+                If bOK Then bOK = typConnection.dbcConnector.CommitTransaction()
+                If Not bOK Then typConnection.dbcConnector.RollbackTransaction()
+            End If
+        Catch ex As Exception
+            If Not bWithinTxn Then typConnection.dbcConnector.RollbackTransaction()
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+            bOK = False
+        End Try
+        Return bOK
+    End Function
+
     ''' <summary>The product with this ID (see the overload above).</summary>
     Public Shared Function GetProduct(ByVal typConnection As IConnectionVars, ByVal lProductID As Long, Optional ByVal bGetImage As Boolean = False, Optional ByVal bProductOnly As Boolean = True) As cls_Product
         Return GetProduct(typConnection, " WHERE [ID] = " & lProductID, bGetImage, bProductOnly)
@@ -407,6 +468,9 @@ Partial Public Class clsProduct
 #End Region
 
 #Region "Functions Called From Search Object"
+    ''' <summary>When set, the lookup (GetDetails) finds kit products only.</summary>
+    Public Property KitProductsOnly As Boolean = False
+
     Public Function GetDetails(ByRef lID As Int64, ByRef sCode As String, ByRef sDescription As String, ByVal sSearch1 As String, ByVal sSearch2 As String, ByVal eSearch As eSearchField, ByVal chlHandler As Handler) As Boolean Implements iGetDetails.GetDetails
         Try
             Dim sSQL As String = ""

@@ -231,4 +231,134 @@ Public Class clsProductWarehouseBatchBin
         Return False
     End Function
 
+    ' Sets a column of a new batch line when the table has it.
+    Private Shared Sub SetColumn(ByVal rowBatch As DataRow, ByVal sColumn As String, ByVal objValue As Object)
+        If rowBatch.Table.Columns.Contains(sColumn) Then rowBatch.Item(sColumn) = If(objValue, DBNull.Value)
+    End Sub
+
+    ' Adds a batch line for line iLine taking dSOHQty (stock units) from the stock row.
+    Private Shared Sub AddBatchLine(ByVal dtsLines As DataSet, ByVal dtsBatchDetails As DataSet, ByVal iLine As Integer, ByVal sLineIDField As String, ByVal sQtyField As String,
+                                    ByVal rowStock As DataRow, ByVal dSOHQty As Decimal, ByVal decConv As Decimal)
+        Dim rowLine As DataRow = dtsLines.Tables(0).Rows(iLine)
+        Dim rowBatch As DataRow = dtsBatchDetails.Tables(0).NewRow
+        SetColumn(rowBatch, sLineIDField, rowLine.Item("ID"))
+        For Each sOrderColumn As String In {"CustomerOrderID", "SalesOrderID"}
+            If rowLine.Table.Columns.Contains(sOrderColumn) Then SetColumn(rowBatch, sOrderColumn, rowLine.Item(sOrderColumn))
+        Next
+        SetColumn(rowBatch, "ProductID", rowLine.Item("ProductID"))
+        SetColumn(rowBatch, "ProductUOMID", If(rowLine.Table.Columns.Contains("ProductUOMID"), rowLine.Item("ProductUOMID"), Nothing))
+        SetColumn(rowBatch, "ProdWHBatchBinID", rowStock.Item("ID"))
+        SetColumn(rowBatch, "BinLocationID", rowStock.Item("BinLocationID"))
+        SetColumn(rowBatch, "SerialBatch", rowStock.Item("Serial_Batch"))
+        SetColumn(rowBatch, "GradeID", rowStock.Item("GradeID"))
+        SetColumn(rowBatch, "UseByDate", rowStock.Item("UseByDate"))
+        SetColumn(rowBatch, "MfgDate", rowStock.Item("MfgDate"))
+        SetColumn(rowBatch, "StockNotesID", rowStock.Item("StockNotesID"))
+        SetColumn(rowBatch, "SOHQtyShipped", dSOHQty)
+        SetColumn(rowBatch, "SOHQtyOrdered", dSOHQty)
+        SetColumn(rowBatch, sQtyField, dSOHQty / decConv)
+        SetColumn(rowBatch, "QtyOrdered", dSOHQty / decConv)
+        dtsBatchDetails.Tables(0).Rows.Add(rowBatch)
+    End Sub
+
+    ' The unit conversion of line iLine (stock units per line unit), 1 when unknown.
+    Private Shared Function GetLineConversion(ByVal rowLine As DataRow) As Decimal
+        If rowLine.Table.Columns.Contains("UOMConvQty") AndAlso Not IsDBNull(rowLine.Item("UOMConvQty")) AndAlso CDec(rowLine.Item("UOMConvQty")) > 0 Then Return CDec(rowLine.Item("UOMConvQty"))
+        Return 1
+    End Function
+
+    ''' <summary>
+    ''' Allocates decQty (in the line's unit) of line iLine of dtsLines to the principal's stock of
+    ''' the product in the warehouse: first expiring, then oldest stock first (FEFO / FIFO), from rows
+    ''' with free stock (SOHQty less ReservedQty, less what batch lines not yet saved already take),
+    ''' in real bins, of grade lGradeID when one is given (any grade but 0 when bGradedStockOnly), not
+    ''' past its use-by date on dteDate unless bIncludeExpired, and not in lstExcludeBinIDs. Each
+    ''' allocation is added to dtsBatchDetails as a new batch line of the line (sLineIDField; its
+    ''' quantity in sQtyField and SOHQtyShipped); the line's earlier batch lines with a stock row
+    ''' count as allocated already. With bReserve the rows' ReservedQty is raised at once. Returns
+    ''' what could not be allocated, in the line's unit (0 when all was).
+    ''' </summary>
+    Public Shared Function AutoPopulateBins(ByVal dtsLines As DataSet, ByVal dtsBatchDetails As DataSet, ByVal iLine As Integer, ByVal decQty As Decimal, ByVal lWarehouseID As Long,
+                                            ByVal dteDate As Date, ByVal sLineIDField As String, ByVal sQtyField As String, ByVal lPrincipalID As Long, ByVal typConnection As IConnectionVars,
+                                            Optional ByVal bIncludeExpired As Boolean = False, Optional ByVal bReserve As Boolean = False, Optional ByVal lGradeID As Long = 0,
+                                            Optional ByVal bGradedStockOnly As Boolean = False, Optional ByVal lstExcludeBinIDs As List(Of Long) = Nothing) As Decimal
+        Dim decRemainSOH As Decimal = 0
+        Dim decConv As Decimal = 1
+        Try
+            Dim rowLine As DataRow = dtsLines.Tables(0).Rows(iLine)
+            decConv = GetLineConversion(rowLine)
+            decRemainSOH = decQty * decConv
+            Dim lLineID As Long = CLng(rowLine.Item("ID"))
+            Dim dicTaken As New Dictionary(Of Long, Decimal)
+            For Each rowBatch As DataRow In dtsBatchDetails.Tables(0).Rows
+                If rowBatch.RowState = DataRowState.Deleted OrElse IsDBNull(rowBatch.Item("ProdWHBatchBinID")) OrElse CLng(rowBatch.Item("ProdWHBatchBinID")) <= 0 Then Continue For
+                Dim decBatchSOH As Decimal = CDec(Val(rowBatch.Item("SOHQtyShipped").ToString))
+                If CLng(rowBatch.Item(sLineIDField)) = lLineID Then decRemainSOH -= decBatchSOH
+                If rowBatch.RowState = DataRowState.Added Then
+                    Dim lBinRowID As Long = CLng(rowBatch.Item("ProdWHBatchBinID"))
+                    dicTaken(lBinRowID) = If(dicTaken.ContainsKey(lBinRowID), dicTaken(lBinRowID), 0) + decBatchSOH
+                End If
+            Next
+            If decRemainSOH <= 0 Then Return 0
+
+            Dim sSQL As String = " SELECT *, [SOHQty] - [ReservedQty] AS [FreeQty] FROM [WMS_ProdWHBatchBin] " &
+                                 " WHERE [PrincipalID] = " & lPrincipalID & " AND [ProductID] = " & CLng(rowLine.Item("ProductID")) & " AND [WarehouseID] = " & lWarehouseID &
+                                 " AND [BinLocationID] > 0 AND [SOHQty] - [ReservedQty] > 0 "
+            If lGradeID > 0 Then
+                sSQL &= " AND [GradeID] = " & lGradeID
+            ElseIf bGradedStockOnly Then
+                sSQL &= " AND [GradeID] > 0 "
+            End If
+            If Not bIncludeExpired Then sSQL &= " AND ([UseByDate] IS NULL OR [UseByDate] >= " & typConnection.dbcConnector.Date2SQL(dteDate.Date) & ") "
+            If lstExcludeBinIDs IsNot Nothing AndAlso lstExcludeBinIDs.Count > 0 Then sSQL &= " AND [BinLocationID] NOT IN (" & String.Join(", ", lstExcludeBinIDs) & ") "
+            sSQL &= " ORDER BY CASE WHEN [UseByDate] IS NULL THEN 1 ELSE 0 END, [UseByDate], [MfgDate], [LastReceiptDate], [ID] "
+            Dim dtsStock As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+            Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsStock)
+                Case TrueFalseErrorType.Error
+                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                    Return decRemainSOH / decConv
+                Case TrueFalseErrorType.True
+                    Return decRemainSOH / decConv
+            End Select
+
+            For Each rowStock As DataRow In dtsStock.Tables(0).Rows
+                If decRemainSOH <= 0 Then Exit For
+                Dim lBinRowID As Long = CLng(rowStock.Item("ID"))
+                Dim decFree As Decimal = CDec(rowStock.Item("FreeQty")) - If(dicTaken.ContainsKey(lBinRowID), dicTaken(lBinRowID), 0)
+                If decFree <= 0 Then Continue For
+                Dim decTake As Decimal = Math.Min(decFree, decRemainSOH)
+                AddBatchLine(dtsLines, dtsBatchDetails, iLine, sLineIDField, sQtyField, rowStock, decTake, decConv)
+                If bReserve Then
+                    Dim sReserve As String = GetSQL_IncreaseAmounts(CDbl(decTake), 0, lBinRowID, typConnection)
+                    If Not If(typConnection.dbcConnector.IsInTransaction, typConnection.dbcConnector.ExecTransaction(sReserve), typConnection.dbcConnector.ExecSQL(sReserve)) Then Exit For
+                End If
+                decRemainSOH -= decTake
+            Next
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return Math.Max(decRemainSOH, 0) / decConv
+    End Function
+
+    ''' <summary>
+    ''' Books decQty (in the line's unit) of line iLine that no stock covers to the warehouse's
+    ''' short-stock location (bin -99, its stock row created when missing), as a batch line of the
+    ''' line in dtsBatchDetails, so a pick slip can be printed without the stock.
+    ''' </summary>
+    Public Shared Sub PopulateShortStockBinLine(ByVal dtsLines As DataSet, ByVal dtsBatchDetails As DataSet, ByVal iLine As Integer, ByVal decQty As Decimal, ByVal lWarehouseID As Long,
+                                                ByVal dteDate As Date, ByVal sLineIDField As String, ByVal sQtyField As String, ByVal lPrincipalID As Long, ByVal typConnection As IConnectionVars)
+        Try
+            If decQty <= 0 Then Exit Sub
+            Dim rowLine As DataRow = dtsLines.Tables(0).Rows(iLine)
+            Dim lShortRowID As Long = CreateDefaultEntry(CLng(rowLine.Item("ProductID")), lWarehouseID, -99, lPrincipalID, typConnection)
+            If lShortRowID <= 0 Then Exit Sub
+            Dim dtsStock As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_WMS_ProdWHBatchBin(typConnection, " WHERE [ID] = " & lShortRowID))
+            If typConnection.dbcConnector.DatasetIsEmpty(dtsStock) <> TrueFalseErrorType.False Then Exit Sub
+            Dim decConv As Decimal = GetLineConversion(rowLine)
+            AddBatchLine(dtsLines, dtsBatchDetails, iLine, sLineIDField, sQtyField, dtsStock.Tables(0).Rows(0), decQty * decConv, decConv)
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+    End Sub
+
 End Class

@@ -23,16 +23,20 @@ Public Class clsPromptPayment
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 Case TrueFalseErrorType.False
                     Dim dtrRow As DataRow = dtsDataset.Tables(0).Rows(0)
-                    ' Every column the entity holds under the same name.
-                    For Each dtcColumn As DataColumn In dtrRow.Table.Columns
-                        Dim prpField As PropertyInfo = GetType(cls_FMS_PromptPayment).GetProperty(dtcColumn.ColumnName)
-                        If prpField Is Nothing OrElse IsDBNull(dtrRow(dtcColumn)) Then Continue For
-                        If prpField.PropertyType.IsEnum Then
-                            prpField.SetValue(typPayment, [Enum].ToObject(prpField.PropertyType, CInt(dtrRow(dtcColumn))))
-                        ElseIf prpField.PropertyType.IsPrimitive OrElse prpField.PropertyType Is GetType(String) OrElse prpField.PropertyType Is GetType(Date) OrElse prpField.PropertyType Is GetType(Decimal) Then
-                            prpField.SetValue(typPayment, Convert.ChangeType(dtrRow(dtcColumn), prpField.PropertyType, Globalization.CultureInfo.InvariantCulture))
-                        End If
-                    Next
+                    If Not IsDBNull(dtrRow("ID")) Then typPayment.ID = CLng(dtrRow("ID"))
+                    If Not IsDBNull(dtrRow("AddressID")) Then typPayment.AddressID = CLng(dtrRow("AddressID"))
+                    If Not IsDBNull(dtrRow("Amount")) Then typPayment.Amount = CDbl(dtrRow("Amount"))
+                    If Not IsDBNull(dtrRow("BankAccountID")) Then typPayment.BankAccountID = CLng(dtrRow("BankAccountID"))
+                    If Not IsDBNull(dtrRow("ChequeID")) Then typPayment.ChequeID = CLng(dtrRow("ChequeID"))
+                    typPayment.CompBranch = dtrRow("CompBranch").ToString
+                    If Not IsDBNull(dtrRow("GLPeriodID")) Then typPayment.GLPeriodID = CLng(dtrRow("GLPeriodID"))
+                    typPayment.Notes = dtrRow("Notes").ToString
+                    typPayment.PayeeName = dtrRow("PayeeName").ToString
+                    If Not IsDBNull(dtrRow("PaymentDate")) Then typPayment.PaymentDate = CDate(dtrRow("PaymentDate"))
+                    If Not IsDBNull(dtrRow("PaymentMethodID")) Then typPayment.PaymentMethodID = CLng(dtrRow("PaymentMethodID"))
+                    typPayment.PaymentNo = dtrRow("PaymentNo").ToString
+                    typPayment.PaymentRef = dtrRow("PaymentRef").ToString
+                    If Not IsDBNull(dtrRow("TaxID")) Then typPayment.TaxID = CLng(dtrRow("TaxID"))
                     clsAddress.GetAddress(typConnection, typPayment.AddressID, typPayment.Address)
                     If bLoadLines Then
                         typPayment.Lines = clsPromptPaymentLine.GetPromptPaymentLines(typPayment.ID, typConnection)

@@ -19,10 +19,10 @@ Partial Public Class clsSalesOrder
             ' The lock check reads its record lock type from parameter "91". TRUE_CASE means
             ' another user holds the lock, and that user is named in the message. FALSE_CASE falls
             ' through to the status checks.
-            Select Case clsRecordLock.CheckLock(Val(typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE",
+            Select Case clsRecordLock.CheckLock(CLng(Val(typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE",
                                                                                       LANTAVIA.Enums.SearchParam_Types.SPT_PARAMVAR,
                                                                                       "91",
-                                                                                      LANTAVIA.Enums.SearchParam_SortByTypes.SPST_ENUMVAR)),
+                                                                                      LANTAVIA.Enums.SearchParam_SortByTypes.SPST_ENUMVAR))),
                                            typSalesOrder.ID, False, typConnection, strLockedBy, strDescription, 0)
                 Case LANTAVIA.Enums.TrueFalseErrorType.ERR_DB
                     Return False

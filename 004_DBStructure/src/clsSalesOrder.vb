@@ -703,6 +703,73 @@ Partial Public Class clsSalesOrder
         Return bReturn
     End Function
 
+    ''' <summary>
+    ''' Inserts a new order with its destination address, lines and extra charges and returns its
+    ''' OrderNo ("" on any failure). A back order (bIsBackOrder) keeps the OrderNo and BackOrderNo it
+    ''' carries; any other order takes the next SALES_ORDER number (with its warehouse's prefix) and
+    ''' BackOrderNo "00". bDespatch is handed to the header's insert. Its own transaction unless
+    ''' bWithinTxn or one is already open.
+    ''' </summary>
+    Public Shared Function InsertSalesOrder(ByVal typSalesOrder As cls_SalesOrder, ByVal bDespatch As Boolean, ByVal bInvoice As Boolean, ByVal bAllowNegative As Boolean,
+                                            ByVal bIsBackOrder As Boolean, ByVal typConnection As IConnectionVars, Optional ByVal bWithinTxn As Boolean = False) As String
+        Dim bOwnTxn As Boolean = Not bWithinTxn AndAlso Not typConnection.dbcConnector.IsInTransaction
+        Dim bReturn As Boolean = False
+        Try
+            If bOwnTxn Then typConnection.dbcConnector.BeginTransaction()
+            typSalesOrder.ID = 0
+            typSalesOrder.DestinationAddressID = clsAddress.SaveAddress(typSalesOrder.DestinationAddress, typConnection)
+            bReturn = (typSalesOrder.DestinationAddressID > -1)
+            If bReturn Then
+                Dim sSQL As String = "DECLARE @OrderNo as nvarchar(20)" & vbNewLine
+                If bIsBackOrder Then
+                    sSQL &= "SET @OrderNo = " & typConnection.dbcConnector.Str2SQL(typSalesOrder.OrderNo) & vbNewLine
+                Else
+                    typSalesOrder.BackOrderNo = "00"
+                    sSQL &= "SET @OrderNo = (" & clsCommonFunctions.GenerateNumber(typConnection, clsAutoNumber.SalesOrder,
+                                                                               clsWarehouse.GetOrderNumberPrefix_IfUsed(typSalesOrder.WarehouseID, typConnection), "", False, "", 0, False) & ")" & vbNewLine
+                End If
+                typSalesOrder.LastUserID = typConnection.chlHandler.UserID
+                bReturn = typConnection.dbcConnector.ExecTransaction(sSQL & GetSQL_Insert_SalesOrder(typSalesOrder, typConnection, bDespatch))
+            End If
+            If bReturn Then
+                typSalesOrder.ID = typConnection.dbcConnector.Identity
+                Dim dtsResult As DataSet = typConnection.dbcConnector.GetDataSet("SELECT OrderNo FROM SalesOrder WHERE ID = " & typSalesOrder.ID)
+                If typConnection.dbcConnector.DatasetIsEmpty(dtsResult) = TrueFalseErrorType.False Then typSalesOrder.OrderNo = dtsResult.Tables(0).Rows(0).Item("OrderNo").ToString
+                bReturn = clsSalesOrderLine.SaveSalesOrderLines(typSalesOrder, typConnection)
+            End If
+            If bReturn Then bReturn = clsSalesOrderExtraCharge.SaveSalesOrderExtraCharges(typSalesOrder, typConnection)
+            If bOwnTxn Then
+                If bReturn Then bReturn = typConnection.dbcConnector.CommitTransaction()
+                If Not bReturn Then
+                    typConnection.dbcConnector.RollbackTransaction()
+                    If typConnection.dbcConnector.GetErrorException IsNot Nothing Then
+                        typConnection.chlHandler.Err_Handler(MethodInfo.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                    End If
+                End If
+            End If
+        Catch ex As Exception
+            If bOwnTxn Then typConnection.dbcConnector.RollbackTransaction()
+            typConnection.chlHandler.Err_Handler(MethodInfo.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+            bReturn = False
+        End Try
+        If bReturn Then
+            typSalesOrder._OrigOperationalStatusID = typSalesOrder.OperationalStatusID
+            Return typSalesOrder.OrderNo
+        End If
+        Return ""
+    End Function
+
+    ''' <summary>
+    ''' The zone of the order's carrier (SubcontractorID) that its delivery address falls in (a blank
+    ''' zone when none); the order keeps its ID in _SubcontractorZoneID.
+    ''' </summary>
+    Public Shared Function GetSubcontractorZone(ByVal typSalesOrder As cls_SalesOrder, ByVal typConnection As IConnectionVars) As cls_TMS_SubcontractorZone
+        Dim typZone As cls_TMS_SubcontractorZone = clsTMS_SubcontractorZone.GetSubcontractorZone(typSalesOrder.SubcontractorID, typSalesOrder.DestinationAddressID, typConnection)
+        If typZone Is Nothing Then typZone = New cls_TMS_SubcontractorZone
+        typSalesOrder._SubcontractorZoneID = typZone.ID
+        Return typZone
+    End Function
+
 #End Region
 
 End Class

@@ -76,6 +76,46 @@ Public Class clsSalesOrderLine
         Return typLines
     End Function
 
+    ''' <summary>
+    ''' The order's line rows (the columns of GetSQL_SalesOrderLine) in line order, with the product's
+    ''' image when bIncludeProductImage; bOutstandingOnly keeps the lines not fully shipped,
+    ''' bShippedOnly those with a quantity shipped. The query's dataset as it comes (an error shows
+    ''' through DatasetIsEmpty).
+    ''' </summary>
+    Public Shared Function GetSalesOrderLinesDataset(ByVal lSalesOrderID As Long, ByVal typConnection As IConnectionVars, Optional ByVal bIncludeProductImage As Boolean = False,
+                                                     Optional ByVal bOutstandingOnly As Boolean = False, Optional ByVal bShippedOnly As Boolean = False) As DataSet
+        Dim sCondition As String = " WHERE [SalesOrderLine].[SalesOrderID] = " & lSalesOrderID
+        If bOutstandingOnly Then sCondition &= " AND [SalesOrderLine].[QtyShipped] < [SalesOrderLine].[QtyOrdered] "
+        If bShippedOnly Then sCondition &= " AND [SalesOrderLine].[QtyShipped] <> 0 "
+        Return typConnection.dbcConnector.GetDataSet(GetSQL_SalesOrderLine(typConnection, sCondition & " ORDER BY [SalesOrderLine].[LineNumber], [SalesOrderLine].[ID] ", bIncludeProductImage))
+    End Function
+
+    ''' <summary>
+    ''' Keeps the warehouse's recently ordered products ([WMS_RecentOrderedProd]) in step with its sales
+    ''' order lines for this product: listed while any line other than lExcludeLineID (-1 for none, the
+    ''' line being deleted otherwise) orders it, taken off when none does. In the open transaction when
+    ''' there is one. False on a failure.
+    ''' </summary>
+    Public Shared Function AddRecentProduct(ByVal lProductID As Long, ByVal lWarehouseID As Long, ByVal typConnection As IConnectionVars, ByVal lExcludeLineID As Long) As Boolean
+        Try
+            If lProductID <= 0 Then Return True
+            Dim sSQL As String = " IF EXISTS (SELECT [SalesOrderLine].[ID] FROM [SalesOrderLine] INNER JOIN [SalesOrder] ON [SalesOrder].[ID] = [SalesOrderLine].[SalesOrderID] " &
+                                 "            WHERE [SalesOrderLine].[ProductID] = @ProductID AND [SalesOrder].[WarehouseID] = @WarehouseID AND [SalesOrderLine].[ID] <> @ExcludeLineID) " & vbNewLine &
+                                 " BEGIN " & vbNewLine &
+                                 "   IF NOT EXISTS (SELECT [ID] FROM [WMS_RecentOrderedProd] WHERE [ProductID] = @ProductID AND [WarehouseID] = @WarehouseID) " & vbNewLine &
+                                 "     INSERT INTO [WMS_RecentOrderedProd] ([ProductID], [WarehouseID]) VALUES (@ProductID, @WarehouseID) " & vbNewLine &
+                                 " END " & vbNewLine &
+                                 " ELSE " & vbNewLine &
+                                 "   DELETE FROM [WMS_RecentOrderedProd] WHERE [ProductID] = @ProductID AND [WarehouseID] = @WarehouseID "
+            Dim htParameters As New Hashtable From {{"@ProductID", lProductID}, {"@WarehouseID", lWarehouseID}, {"@ExcludeLineID", lExcludeLineID}}
+            If typConnection.dbcConnector.IsInTransaction Then Return typConnection.dbcConnector.ExecTransaction(sSQL, htParameters)
+            Return typConnection.dbcConnector.ExecSQL(sSQL, htParameters)
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return False
+    End Function
+
     ''' <summary>The lines with these IDs, each with its batch lines.</summary>
     Public Shared Function GetSalesOrderLines(ByVal lstLineIDs As List(Of Long), ByVal typConnection As IConnectionVars) As cls_SalesOrderLine()
         If lstLineIDs Is Nothing OrElse lstLineIDs.Count = 0 Then Return New cls_SalesOrderLine() {}

@@ -519,8 +519,8 @@ Public Class clsStockMovementPrint : Implements IDisposable
 					sToWHAddress = .Address & vbCrLf & .Suburb & " " & ._StateCode & " " & .Postcode
 				End With
 			End If
-			sFromWHPhone = clsTelephone.GetDefaultPhoneNoOrFaxNo(ReferenceType.Warehouse, _typFromWarehouse.ID, , typConnection)
-			sToWHPhone = clsTelephone.GetDefaultPhoneNoOrFaxNo(ReferenceType.Warehouse, _typToWarehouse.ID, , typConnection)
+			sFromWHPhone = clsTelephone.GetDefaultPhoneNoOrFaxNo(ReferenceType.Warehouse, _typFromWarehouse.ID, TelephoneType.Telephone, typConnection)
+			sToWHPhone = clsTelephone.GetDefaultPhoneNoOrFaxNo(ReferenceType.Warehouse, _typToWarehouse.ID, TelephoneType.Telephone, typConnection)
 			sFromWHEmail = clsEmail.GetDefaultEmail(ReferenceType.Warehouse, _typFromWarehouse.ID, typConnection).EmailAddress
 			sToWHEmail = clsEmail.GetDefaultEmail(ReferenceType.Warehouse, _typToWarehouse.ID, typConnection).EmailAddress
 

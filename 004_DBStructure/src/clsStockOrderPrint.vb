@@ -377,7 +377,7 @@ Public Class clsStockOrderPrint
             Dim bPickPrintFlag As Boolean
 
             objPrincipal = New clsPrincipal
-            objPrincipal.GetDetails(_typStockorder.PrincipalID, sPrincipalNo, sPrincipalName, "", "", AdvancedTextBox.eSearchField.Code, _typConnection.chlHandler)
+            objPrincipal.GetDetails(_typStockorder.PrincipalID, sPrincipalNo, sPrincipalName, "", "", AdvancedTextBox.eSearchField.ID, _typConnection.chlHandler)
 
 
             ' Return mode always uses the DocumentHeaderRA template. Otherwise status code 2 picks

@@ -157,7 +157,7 @@ Public Class clsWarehouse_ML
 
             ' A query error inside the existence check also returns False, so it leads to the
             ' insert branch.
-            If IsExist_WMS_Warehouse_ML(typWMS_Warehouse.ID, typConnection.chlHandler.Language.CurrentLanguageID, typConnection) Then
+            If IsExist_WMS_Warehouse_ML(typWMS_Warehouse.ID, CInt(typConnection.chlHandler.Language.CurrentLanguageID), typConnection) Then
                 sSQL = GetSQL_Update_WMS_Warehouse_ML(typWMS_Warehouse, typConnection)
 
             Else
@@ -199,13 +199,13 @@ Public Class clsWarehouse_ML
             ' DatasetIsEmpty tells an error apart from an empty result, so an error can be
             ' reported before the function falls through to False.
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dstReadings)
-                Case LANTAVIA.DataBase.dbConnector.enumDatasetStatus.DATASET_ERROR
+                Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
 
-                Case LANTAVIA.DataBase.dbConnector.enumDatasetStatus.DATASET_HASROWS
+                Case TrueFalseErrorType.False
                     Return True
 
-                Case LANTAVIA.DataBase.dbConnector.enumDatasetStatus.DATASET_NOROWS
+                Case TrueFalseErrorType.True
                     Return False
 
                 Case Else

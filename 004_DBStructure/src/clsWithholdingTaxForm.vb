@@ -21,7 +21,12 @@ Public Class clsWithholdingTaxForm
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 Case TrueFalseErrorType.False
-                    clsPreInvoiceHeader.FillFromRow(typForm, dtsDataset.Tables(0).Rows(0))
+                    Dim dtrRow As DataRow = dtsDataset.Tables(0).Rows(0)
+                    If Not IsDBNull(dtrRow("ID")) Then typForm.ID = CLng(dtrRow("ID"))
+                    typForm.CompBranch = dtrRow("CompBranch").ToString
+                    If Not IsDBNull(dtrRow("PNDTypeID")) Then typForm.PNDTypeID = CLng(dtrRow("PNDTypeID"))
+                    If Not IsDBNull(dtrRow("TaxID")) Then typForm.TaxID = CLng(dtrRow("TaxID"))
+                    typForm.WTFormNumber = dtrRow("WTFormNumber").ToString
             End Select
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)

@@ -893,7 +893,7 @@ Public Class cls_DataMap
                 ' Counts occurrences of "LIN+" in the whole message. Split returns one more part
                 ' than there are separators, so three LIN segments give four parts and a count of
                 ' 3.
-                iLINCount = sDestinationTextRow.Split("LIN+", StringSplitOptions.None).Length - 1
+                iLINCount = sDestinationTextRow.Split({"LIN+"}, StringSplitOptions.None).Length - 1
                 sDestinationTextRow = sDestinationTextRow.Replace("[@LINCount]", iLINCount)
                 sDestinationTextRow = sDestinationTextRow.Replace("[@Date]", Format(Date.Today, "yyyyMMdd"))
                 sDestinationTextRow = sDestinationTextRow.Replace("[@Time]", Format(Date.Now, "HHmm"))
@@ -2328,7 +2328,7 @@ Public Class cls_DataMap
                 ' dropped before splitting.
                 sSourceDetailRows(iPos) = sSourceDataRow.Trim
 
-                iNumberOfColumns = sSourceDataRow.Split(SegmentDelimitors(0), StringSplitOptions.None).Length - 1
+                iNumberOfColumns = sSourceDataRow.Split({SegmentDelimitors(0)}, StringSplitOptions.None).Length - 1
                 If iNumberOfColumns > iMaxFieldCount Then iMaxFieldCount = iNumberOfColumns
 
             Next

@@ -622,4 +622,12 @@ Public Class clsStockTransaction
         Return sSQL
     End Function
 
+    ''' <summary>
+    ''' The TransactionType stored on [WMS_StockTransaction] for transactions of this kind (the
+    ''' number of StockTransType, as GetSQL_Insert_WMS_StockTransaction writes it).
+    ''' </summary>
+    Public Shared Function GetSerialBatchTransactionType(ByVal eTransactionType As StockTransType) As Integer
+        Return CInt(eTransactionType)
+    End Function
+
 End Class

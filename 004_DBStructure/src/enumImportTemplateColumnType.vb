@@ -246,4 +246,21 @@ Public Enum enumImportTemplateColumnType
     Ratecard_Service = 10008
     Ratecard_Return_Reciprocal = 10009
     Ratecard_Band = 10010
+    ' Members the import engine names that the list above did not hold.
+    DebtorCustomer = 10011
+    DebtorBranch = 10012
+    PrincipalCustomer = 10013
+    PrincipalBranch = 10014
+    Desc_Area = 10015
+    Code_Client = 10016
+    Code_Brand = 10017
+    Code_Area = 10018
+    PriceAttributeDesc = 10019
+    QtyBR_Description = 10020
+    STDLookupSource = 10021
+    DimType = 10022
+    DimThreshold = 10023
+    JobAdditionalCharges = 10024
+    PricingCodeMatch = 10025
+    MainPricingCode = 10026
 End Enum

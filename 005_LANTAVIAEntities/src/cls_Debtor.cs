@@ -10,6 +10,9 @@ namespace LANTAVIA.Entities
     public class cls_Debtor
     {
         public long ID { get; set; }
+        public cls_DebtorGLAccount[] DebtorGLAccounts { get; set; } = Array.Empty<cls_DebtorGLAccount>();
+        public cls_DebtorSubcontractor[] DebtorSubcontractors { get; set; } = Array.Empty<cls_DebtorSubcontractor>();
+        public cls_DebtorDocumentFormat[] DocumentFormats { get; set; } = Array.Empty<cls_DebtorDocumentFormat>();
         public string ABN { get; set; } = "";
         public long AccountStatusID { get; set; }
         public int Active { get; set; }
