@@ -298,27 +298,64 @@ Partial Public Class clsBatchCard
             sSQL &= ", [PercYield], [ConformFlag], [QCSpecGravity], [QCDateTested], [StatusID], [PrintVersion], [CompletedPrintFlag], [CompletionDate], [TestedByID], [ReviewedByID]"
             sSQL &= ", [IssuedDate], [WarehouseID], [MasterBatchID], [QtyCompleted], [ProductID], [TotalLabourCost], [TotalMaterialCost], [TotalOverheadCost], [TotalPackagingCost]"
             sSQL &= ", [FormulaQty], [ParentBatchCardID], [TopMostBatchCardID], [ActivePickJobID], [PickedQty], [TargetAmount], [TargetUOMID], [MultipleProdFlag], [EstDueDate]) VALUES ("
-            sSQL &= GetSQL_BatchCardValues(typBatchCard, typConnection) & ") " & vbNewLine
+            sSQL &= String.Join(", ", GetSQL_BatchCardValues(typBatchCard, typConnection)) & ") " & vbNewLine
         End With
         Return sSQL
     End Function
 
-    Private Shared Function GetSQL_BatchCardValues(ByVal typBatchCard As cls_VALLATRO_BatchCard, ByVal typConnection As IConnectionVars) As String
-        Dim sSQL As String
+    Private Shared Function GetSQL_BatchCardValues(ByVal typBatchCard As cls_VALLATRO_BatchCard, ByVal typConnection As IConnectionVars) As List(Of String)
+        Dim lstValues As New List(Of String)
         With typBatchCard
-            sSQL = typConnection.dbcConnector.Str2SQL(.BatchNumber) & ", " & .FormulaID & ", " & .ProcedureID & ", " & .FMWorkCentreID
-            sSQL &= ", " & typConnection.dbcConnector.Date2SQL(.EnteredDate) & ", " & .EnteredByID & ", " & typConnection.dbcConnector.Date2SQL(.ScheduledDate) & ", " & typConnection.dbcConnector.Date2SQL(.ScheduledEndDate)
-            sSQL &= ", " & CStr(.Quantity) & ", " & .UOMID & ", " & typConnection.dbcConnector.Str2SQL(.Labelling) & ", " & typConnection.dbcConnector.Str2SQL(.Packaging) & ", " & typConnection.dbcConnector.Str2SQL(.Notes)
-            sSQL &= ", " & typConnection.dbcConnector.Date2SQL(.LastUpdated) & ", " & .LastUserID & ", " & CInt(.Active)
-            sSQL &= ", " & typConnection.dbcConnector.Date2SQL(.StartBatchTime) & ", " & typConnection.dbcConnector.Date2SQL(.FinishBatchTime) & ", " & CStr(.Hours) & ", " & CStr(.OverheadHours)
-            sSQL &= ", " & CStr(.PercYield) & ", " & CInt(.ConformFlag) & ", " & CStr(.QCSpecGravity) & ", " & typConnection.dbcConnector.Date2SQL(.QCDateTested) & ", " & .StatusID
-            sSQL &= ", " & .PrintVersion & ", " & .CompletedPrintFlag & ", " & typConnection.dbcConnector.Date2SQL(.CompletionDate) & ", " & .TestedByID & ", " & .ReviewedByID
-            sSQL &= ", " & typConnection.dbcConnector.Date2SQL(.IssuedDate) & ", " & .WarehouseID & ", " & .MasterBatchID & ", " & CStr(.QtyCompleted) & ", " & .ProductID
-            sSQL &= ", " & CStr(.TotalLabourCost) & ", " & CStr(.TotalMaterialCost) & ", " & CStr(.TotalOverheadCost) & ", " & CStr(.TotalPackagingCost)
-            sSQL &= ", " & CStr(.FormulaQty) & ", " & .ParentBatchCardID & ", " & .TopMostBatchCardID & ", " & .ActivePickJobID & ", " & CStr(.PickedQty)
-            sSQL &= ", " & CStr(.TargetAmount) & ", " & .TargetUOMID & ", " & CInt(.MultipleProdFlag) & ", " & typConnection.dbcConnector.Date2SQL(.EstDueDate)
+            lstValues.Add(typConnection.dbcConnector.Str2SQL(.BatchNumber))
+            lstValues.Add(CStr(.FormulaID))
+            lstValues.Add(CStr(.ProcedureID))
+            lstValues.Add(CStr(.FMWorkCentreID))
+            lstValues.Add(typConnection.dbcConnector.Date2SQL(.EnteredDate))
+            lstValues.Add(CStr(.EnteredByID))
+            lstValues.Add(typConnection.dbcConnector.Date2SQL(.ScheduledDate))
+            lstValues.Add(typConnection.dbcConnector.Date2SQL(.ScheduledEndDate))
+            lstValues.Add(CStr(.Quantity))
+            lstValues.Add(CStr(.UOMID))
+            lstValues.Add(typConnection.dbcConnector.Str2SQL(.Labelling))
+            lstValues.Add(typConnection.dbcConnector.Str2SQL(.Packaging))
+            lstValues.Add(typConnection.dbcConnector.Str2SQL(.Notes))
+            lstValues.Add(typConnection.dbcConnector.Date2SQL(.LastUpdated))
+            lstValues.Add(CStr(.LastUserID))
+            lstValues.Add(CStr(CInt(.Active)))
+            lstValues.Add(typConnection.dbcConnector.Date2SQL(.StartBatchTime))
+            lstValues.Add(typConnection.dbcConnector.Date2SQL(.FinishBatchTime))
+            lstValues.Add(CStr(.Hours))
+            lstValues.Add(CStr(.OverheadHours))
+            lstValues.Add(CStr(.PercYield))
+            lstValues.Add(CStr(CInt(.ConformFlag)))
+            lstValues.Add(CStr(.QCSpecGravity))
+            lstValues.Add(typConnection.dbcConnector.Date2SQL(.QCDateTested))
+            lstValues.Add(CStr(.StatusID))
+            lstValues.Add(CStr(.PrintVersion))
+            lstValues.Add(CStr(.CompletedPrintFlag))
+            lstValues.Add(typConnection.dbcConnector.Date2SQL(.CompletionDate))
+            lstValues.Add(CStr(.TestedByID))
+            lstValues.Add(CStr(.ReviewedByID))
+            lstValues.Add(typConnection.dbcConnector.Date2SQL(.IssuedDate))
+            lstValues.Add(CStr(.WarehouseID))
+            lstValues.Add(CStr(.MasterBatchID))
+            lstValues.Add(CStr(.QtyCompleted))
+            lstValues.Add(CStr(.ProductID))
+            lstValues.Add(CStr(.TotalLabourCost))
+            lstValues.Add(CStr(.TotalMaterialCost))
+            lstValues.Add(CStr(.TotalOverheadCost))
+            lstValues.Add(CStr(.TotalPackagingCost))
+            lstValues.Add(CStr(.FormulaQty))
+            lstValues.Add(CStr(.ParentBatchCardID))
+            lstValues.Add(CStr(.TopMostBatchCardID))
+            lstValues.Add(CStr(.ActivePickJobID))
+            lstValues.Add(CStr(.PickedQty))
+            lstValues.Add(CStr(.TargetAmount))
+            lstValues.Add(CStr(.TargetUOMID))
+            lstValues.Add(CStr(CInt(.MultipleProdFlag)))
+            lstValues.Add(typConnection.dbcConnector.Date2SQL(.EstDueDate))
         End With
-        Return sSQL
+        Return lstValues
     End Function
 
     ''' <summary>
@@ -335,8 +372,8 @@ Partial Public Class clsBatchCard
                                         "FormulaQty", "ParentBatchCardID", "TopMostBatchCardID", "ActivePickJobID", "PickedQty", "TargetAmount", "TargetUOMID", "MultipleProdFlag", "EstDueDate"}
             typBatchCard.LastUpdated = Now
             typBatchCard.LastUserID = typConnection.chlHandler.UserID
-            ' The values come in the order of the insert, so both statements stay one column list.
-            Dim sValues() As String = SplitSQLValues(GetSQL_BatchCardValues(typBatchCard, typConnection))
+            ' The values come in the order of the insert, so both statements keep one column list.
+            Dim sValues As List(Of String) = GetSQL_BatchCardValues(typBatchCard, typConnection)
             sSQL = " UPDATE [VALLATRO_BatchCard] SET "
             For iColumn As Integer = 0 To sColumns.Length - 1
                 If iColumn > 0 Then sSQL &= ", "
@@ -348,25 +385,6 @@ Partial Public Class clsBatchCard
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
         Return sSQL
-    End Function
-
-    ''' <summary>
-    ''' Splits a VALUES list at the commas outside quoted text.
-    ''' </summary>
-    Private Shared Function SplitSQLValues(ByVal sValues As String) As String()
-        Dim lstValues As New List(Of String)
-        Dim bInQuote As Boolean = False
-        Dim iStart As Integer = 0
-        For iChar As Integer = 0 To sValues.Length - 1
-            If sValues(iChar) = "'"c Then
-                bInQuote = Not bInQuote
-            ElseIf sValues(iChar) = ","c AndAlso Not bInQuote Then
-                lstValues.Add(sValues.Substring(iStart, iChar - iStart).Trim)
-                iStart = iChar + 1
-            End If
-        Next
-        lstValues.Add(sValues.Substring(iStart).Trim)
-        Return lstValues.ToArray
     End Function
 
     Private Shared Function GetSQL_InsertHistory(ByVal lBatchCardID As Long, ByVal eAction As eBatchCardHistoryAction, ByVal typConnection As IConnectionVars) As String

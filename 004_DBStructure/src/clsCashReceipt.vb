@@ -99,15 +99,16 @@ Public Class clsCashReceipt
     End Function
 
     ''' <summary>
-    ''' The SQL that writes an existing receipt back in GL period lGLPeriodID, its lines replaced
-    ''' when bReplaceLines, and with bPostToLedger posts it to the debtors ledger.
+    ''' The SQL that writes an existing receipt back in GL period lGLPeriodID, its lines replaced by
+    ''' its Details when bReplaceLines (not when Details is Nothing), and with bPostToLedger posts it
+    ''' to the debtors ledger.
     ''' </summary>
     Public Shared Function GetSQL_UpdateCashReceipt(ByVal typCashReceipt As cls_FMS_CashReceiptsHeader, ByVal bPostToLedger As Boolean, ByVal lGLPeriodID As Long, ByVal typConnection As IConnectionVars, ByVal bReplaceLines As Boolean) As String
         Dim sSQL As String = ""
         Try
             typCashReceipt.GLPeriodID = lGLPeriodID
             sSQL = clsCashReceiptsHeader.GetSQL_Update_FMS_CashReceiptsHeader(typCashReceipt, False, typConnection) & vbNewLine
-            If bReplaceLines Then
+            If bReplaceLines AndAlso typCashReceipt.Details IsNot Nothing Then
                 sSQL &= " DELETE FROM [FMS_CashReceiptsLines] WHERE [CashReceiptsHeaderID] = " & typCashReceipt.ID & vbNewLine
                 sSQL &= GetSQL_InsertLines(typCashReceipt, CStr(typCashReceipt.ID))
             End If

@@ -939,18 +939,28 @@ Partial Public Class clsMFGJob
 
     ''' <summary>
     ''' The jobs for the sub-assemblies of a job: one for each process line under lParentProcessID
-    ''' (0 = the top of the parts list) that is made from a BOM of its own (OtherBOMID) and not
+    ''' (0 = the top of the parts list; the top node itself is left out) that is made from a BOM of its own (OtherBOMID) and not
     ''' taken whole from stock (DebitAssemblyOnly). Each sub-job makes the line's quantity for the
     ''' job's quantity, in the job's warehouses and status, at level iLevel + 1, with its BOM's
-    ''' parts list. bUseRootOffsetDays starts every sub-job on the top job's dates.
+    ''' parts list. A sub-job is required, and due to finish, when its parent starts;
+    ''' bUseRootOffsetDays keeps the parent's required and finish dates instead.
     ''' </summary>
     Public Function GetSubJobs(ByVal typMFG_Job As cls_MFG_Job, ByVal iLevel As Integer, ByVal typConnection As IConnectionVars, ByVal lParentProcessID As Long,
                                ByVal bUseRootOffsetDays As Boolean, ByVal typProcesses() As cls_MFG_BOMProcess) As List(Of cls_MFG_Job)
         Dim lstSubJobs As New List(Of cls_MFG_Job)
         Try
             If typProcesses Is Nothing Then Return lstSubJobs
+            ' Under the top (lParentProcessID 0) the lines hang from no line or from the top node
+            ' itself (TopLevel), which is the job's own product and gets no sub-job.
+            Dim lstTopIDs As New List(Of Long) From {0}
+            If lParentProcessID = 0 Then lstTopIDs.AddRange(From typTop In typProcesses Where typTop IsNot Nothing AndAlso typTop.TopLevel <> 0 Select typTop.ID)
             For Each typProcess As cls_MFG_BOMProcess In typProcesses
-                If typProcess Is Nothing OrElse typProcess.ParentID <> lParentProcessID Then Continue For
+                If typProcess Is Nothing OrElse typProcess.TopLevel <> 0 Then Continue For
+                If lParentProcessID = 0 Then
+                    If Not lstTopIDs.Contains(typProcess.ParentID) Then Continue For
+                ElseIf typProcess.ParentID <> lParentProcessID Then
+                    Continue For
+                End If
                 If typProcess.OtherBOMID <= 0 OrElse typProcess.DebitAssemblyOnly = YesNoType.Yes Then Continue For
                 Dim lMaxPosition As Long = 0
                 Dim typSubJob As New cls_MFG_Job

@@ -26,7 +26,7 @@ Public Class SecurityJobTests
         If _frmMain IsNot Nothing Then Close()
         Assert.True(Mod_Start.Initialise())
         gchlHandler.SuppressMessages = True
-        Assert.True(gsecSecurity.Login(sUser, sPassword, False), gchlHandler.GetMessageHistory() & "|" & Scalar("SELECT COUNT(*) FROM [User]") & "|" & Scalar("SELECT [PasswordHash] FROM [User] WHERE ID = 1") & "|" & Scalar("SELECT [Username] FROM [User] WHERE ID = 1"))
+        Assert.True(gsecSecurity.Login(sUser, sPassword, False), gchlHandler.GetMessageHistory())
         gchlHandler.UserName = sUser
         _frmMain = New frmMenu
         gchlHandler.ApplicationObject = _frmMain
@@ -194,7 +194,7 @@ Public Class SecurityJobTests
     Public Sub UserPermissions_ShowTheNewUsersRights()
         With gtypConnection.dbcConnector
             Assert.True(.ExecSQL("INSERT INTO [Function] ([Code], [Description], [Type]) VALUES ('mnuUserListing', 'Users', 2)"))
-            Assert.True(.ExecSQL("INSERT INTO [Function] ([Code], [Description], [Type]) VALUES ('mnuAddUser', 'User - Entry', 2)"))
+            Assert.True(.ExecSQL("INSERT INTO [Function] ([Code], [Description], [Type], [SortingPosition]) VALUES ('mnuAddUser', 'User - Entry', 2, 1)"))
             Assert.True(.ExecSQL("INSERT INTO [User] ([Username], [Active], [RestrictWarehouses]) VALUES ('clerk', 1, 0)"))
             Assert.True(.ExecSQL("INSERT INTO [UserGroup] ([Code]) VALUES ('CLERKS')"))
             Assert.True(.ExecSQL("INSERT INTO [FunctionGroup] ([Code]) VALUES ('USERS')"))
