@@ -614,8 +614,8 @@ Partial Public Class clsBatchCard
     ''' from the formula's base quantity and raised by the wastage set for the finished product. A
     ''' product whose declared weight differs from its target weight (typProdAltUOM) is made to the
     ''' declared weight. bForPick leaves out non-inventory materials, bExcludeConsumables the
-    ''' consumables. Materials that are finished products of the card (dicFinishedProds) are made,
-    ''' not used, and are left out.
+    ''' consumables. The pick's dicFinishedProds is passed along as the callers have it; the list
+    ''' does not depend on it.
     ''' </summary>
     Public Shared Sub GetPartsList(ByVal typBatchCard As cls_VALLATRO_BatchCard, ByVal typProdAltUOM As cls_ProdAltUOM, ByVal dtvParts As DataView, ByVal decBatchQty As Decimal, ByVal dtvWastage As DataView,
                                    ByVal typConnection As IConnectionVars, ByVal bForPick As Boolean, ByVal bExcludeConsumables As Boolean, ByVal dicFinishedProds As Dictionary(Of Long, cls_PickProduct))
@@ -635,7 +635,6 @@ Partial Public Class clsBatchCard
                 If typLine.MixHeading = YesNoType.Yes OrElse typLine.ProductID = 0 Then Continue For
                 If bForPick AndAlso typLine._NonInventory = YesNoType.Yes Then Continue For
                 If bExcludeConsumables AndAlso typLine._IsConsumable Then Continue For
-                If dicFinishedProds IsNot Nothing AndAlso dicFinishedProds.ContainsKey(typLine.ProductID) Then Continue For
 
                 Dim decWastage As Decimal = 0
                 Dim decTargetAmount As Decimal = 0
@@ -648,12 +647,13 @@ Partial Public Class clsBatchCard
                     dtvWastage.RowFilter = ""
                 End If
                 Dim decQty As Decimal = typLine.Quantity * decRatio * (1 + decWastage / 100)
+                Dim typLineUOM As cls_ProdAltUOM = clsProdAltUOM.GetProdAltUOM(typConnection, -1, typLine.ProductID, typLine.UOMID)
+                Dim decSOHConvQty As Decimal = If(typLineUOM IsNot Nothing, CDec(typLineUOM.ConversionQty), 0D)
 
                 dtvParts.RowFilter = "ProductID = " & typLine.ProductID & " AND MixName = " & typConnection.dbcConnector.Str2RowFilter(typLine.MixName)
                 If dtvParts.Count > 0 Then
                     dtvParts(0)("Quantity") = CDec(dtvParts(0)("Quantity")) + decQty
                 Else
-                    Dim typLineUOM As cls_ProdAltUOM = clsProdAltUOM.GetProdAltUOM(typConnection, -1, typLine.ProductID, typLine.UOMID)
                     Dim dtrPart As DataRow = dtvParts.Table.NewRow
                     dtrPart("ProductID") = typLine.ProductID
                     dtrPart("ProductCode") = typLine._ProductCode
@@ -664,7 +664,7 @@ Partial Public Class clsBatchCard
                     dtrPart("UOMID") = typLine.UOMID
                     dtrPart("UOMCode") = typLine._UOMCode
                     dtrPart("UOMDesc") = typLine._UOMDesc
-                    dtrPart("SOHConvQty") = If(typLineUOM IsNot Nothing, CDec(typLineUOM.ConversionQty), 0D)
+                    dtrPart("SOHConvQty") = decSOHConvQty
                     dtrPart("SOH_UOMID") = typLine._SOH_UOMID
                     dtrPart("Storage_UOMID") = typLine._Storage_UOMID
                     dtrPart("IsPackaging") = CInt(typLine.IsPackaging)

@@ -19,25 +19,23 @@ Public Class clsMFGChassis
 
     Public Shared Function Populate_MFG_Chassis(ByVal dtrRow As DataRow) As cls_MFG_Chassis
         Dim typChassis As New cls_MFG_Chassis
-        With dtrRow
-            typChassis.ID = CLng(.Item("ID"))
-            typChassis.ProductID = CLng(.Item("ProductID"))
-            typChassis.StatusID = CLng(.Item("StatusID"))
-            typChassis.JobID = CLng(.Item("JobID"))
-            typChassis.Code = .Item("Code").ToString
-            typChassis.Description = .Item("Description").ToString
-            typChassis.Notes = .Item("Notes").ToString
-            typChassis.SalesOrderLineID = CLng(.Item("SalesOrderLineID"))
-            typChassis.PlyColourID = CLng(.Item("PlyColourID"))
-            typChassis.CushionColourID = CLng(.Item("CushionColourID"))
-            typChassis.Awning = CInt(.Item("Awning"))
-            typChassis.ChassisTypeID = CLng(.Item("ChassisTypeID"))
-            typChassis.Active = CInt(.Item("Active"))
-            typChassis.CreatedBy = CLng(.Item("CreatedBy"))
-            typChassis.CreatedDate = CDate(.Item("CreatedDate"))
-            typChassis.LastUpdatedBy = CLng(.Item("LastUpdatedBy"))
-            typChassis.LastUpdatedDate = CDate(.Item("LastUpdatedDate"))
-        End With
+        If Not IsDBNull(dtrRow("ID")) Then typChassis.ID = CLng(dtrRow("ID"))
+        If Not IsDBNull(dtrRow("ProductID")) Then typChassis.ProductID = CLng(dtrRow("ProductID"))
+        If Not IsDBNull(dtrRow("StatusID")) Then typChassis.StatusID = CLng(dtrRow("StatusID"))
+        If Not IsDBNull(dtrRow("JobID")) Then typChassis.JobID = CLng(dtrRow("JobID"))
+        typChassis.Code = dtrRow("Code").ToString
+        typChassis.Description = dtrRow("Description").ToString
+        typChassis.Notes = dtrRow("Notes").ToString
+        If Not IsDBNull(dtrRow("SalesOrderLineID")) Then typChassis.SalesOrderLineID = CLng(dtrRow("SalesOrderLineID"))
+        If Not IsDBNull(dtrRow("PlyColourID")) Then typChassis.PlyColourID = CLng(dtrRow("PlyColourID"))
+        If Not IsDBNull(dtrRow("CushionColourID")) Then typChassis.CushionColourID = CLng(dtrRow("CushionColourID"))
+        If Not IsDBNull(dtrRow("Awning")) Then typChassis.Awning = CInt(dtrRow("Awning"))
+        If Not IsDBNull(dtrRow("ChassisTypeID")) Then typChassis.ChassisTypeID = CLng(dtrRow("ChassisTypeID"))
+        If Not IsDBNull(dtrRow("Active")) Then typChassis.Active = CInt(dtrRow("Active"))
+        If Not IsDBNull(dtrRow("CreatedBy")) Then typChassis.CreatedBy = CLng(dtrRow("CreatedBy"))
+        If Not IsDBNull(dtrRow("CreatedDate")) Then typChassis.CreatedDate = CDate(dtrRow("CreatedDate"))
+        If Not IsDBNull(dtrRow("LastUpdatedBy")) Then typChassis.LastUpdatedBy = CLng(dtrRow("LastUpdatedBy"))
+        If Not IsDBNull(dtrRow("LastUpdatedDate")) Then typChassis.LastUpdatedDate = CDate(dtrRow("LastUpdatedDate"))
         Return typChassis
     End Function
 

@@ -16,18 +16,17 @@ Public Class clsMFGFloorPlan
             Dim dtsFloorPlan As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT * FROM [MFG_FloorPlan] WHERE [ID] = " & lFloorPlanID)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsFloorPlan)
                 Case TrueFalseErrorType.False
-                    With dtsFloorPlan.Tables(0).Rows(0)
-                        typFloorPlan.ID = CLng(.Item("ID"))
-                        typFloorPlan.Code = .Item("Code").ToString
-                        typFloorPlan.Description = .Item("Description").ToString
-                        typFloorPlan.SecondDescription = .Item("SecondDescription").ToString
-                        typFloorPlan.Notes = .Item("Notes").ToString
-                        typFloorPlan.Active = CInt(.Item("Active"))
-                        typFloorPlan.CreatedBy = CLng(.Item("CreatedBy"))
-                        typFloorPlan.CreatedDate = CDate(.Item("CreatedDate"))
-                        typFloorPlan.LastUpdatedBy = CLng(.Item("LastUpdatedBy"))
-                        typFloorPlan.LastUpdatedDate = CDate(.Item("LastUpdatedDate"))
-                    End With
+                    Dim dtrRow As DataRow = dtsFloorPlan.Tables(0).Rows(0)
+                    If Not IsDBNull(dtrRow("ID")) Then typFloorPlan.ID = CLng(dtrRow("ID"))
+                    typFloorPlan.Code = dtrRow("Code").ToString
+                    typFloorPlan.Description = dtrRow("Description").ToString
+                    typFloorPlan.SecondDescription = dtrRow("SecondDescription").ToString
+                    typFloorPlan.Notes = dtrRow("Notes").ToString
+                    If Not IsDBNull(dtrRow("Active")) Then typFloorPlan.Active = CInt(dtrRow("Active"))
+                    If Not IsDBNull(dtrRow("CreatedBy")) Then typFloorPlan.CreatedBy = CLng(dtrRow("CreatedBy"))
+                    If Not IsDBNull(dtrRow("CreatedDate")) Then typFloorPlan.CreatedDate = CDate(dtrRow("CreatedDate"))
+                    If Not IsDBNull(dtrRow("LastUpdatedBy")) Then typFloorPlan.LastUpdatedBy = CLng(dtrRow("LastUpdatedBy"))
+                    If Not IsDBNull(dtrRow("LastUpdatedDate")) Then typFloorPlan.LastUpdatedDate = CDate(dtrRow("LastUpdatedDate"))
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
             End Select

@@ -58,4 +58,26 @@ Public Class ClientTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub LogViewer_ListsTheLogsEntries_AndFiltersThemByDate()
+        Dim prcLog As New LogSystem.Processor
+        prcLog.WriteSystemLog(LogSystem.eLogType.WarningLog, "ClientTests", "first entry")
+        prcLog.WriteSystemLog(LogSystem.eLogType.InformationLog, "ClientTests", "second entry")
+        Assert.True(gsecSecurity.Login("admin", "admin", False))
+        Using frmMain As New frmMenu
+            gchlHandler.ApplicationObject = frmMain
+            Dim frmLog As Form = frmMain.GetMenuForm("mnulogviewer", True)
+            Dim lvwListing As ListView = frmLog.Controls.Find("lvwListing", True).Single
+            Dim lstShown = Function() lvwListing.Items.Cast(Of ListViewItem).SelectMany(Function(itm) itm.SubItems.Cast(Of ListViewItem.ListViewSubItem)).Select(Function(sub_) sub_.Text).ToList
+            Assert.Contains("first entry", lstShown())
+            Assert.Contains("second entry", lstShown())
+            ' The designer hides the date range; shown, it filters: from tomorrow on, today's entries are left out.
+            Dim dtpFrom As DateTimePicker = frmLog.Controls.Find("dtpFrom", True).Single
+            dtpFrom.Visible = True
+            dtpFrom.Value = Today.AddDays(1)
+            Assert.DoesNotContain("second entry", lstShown() & "|" & dtpFrom.Visible & "|" & LogSystem.gchlHandler.GetMessageHistory() & gchlHandler.GetMessageHistory())
+            frmLog.Close()
+        End Using
+    End Sub
+
 End Class
