@@ -2553,12 +2553,14 @@ INSERT INTO [SystemInfo] ([PasswordsUpdated], [PasswordsHashed]) VALUES (1, 1)
 GO
 
 -- Yes/No (clsYesNoVar finds each by NumField1), the rounding directions (enumRoundingDirection in
--- NumField1, for frmRounding) and the record lock types that the security,
--- promotion and preference screens look up (by NumField1 or by ID, both the eRecordLockType value).
+-- NumField1, for frmRounding), the country of language 1 (frmUser needs one for a new user) and
+-- the record lock types that the security, promotion and preference screens look up (by NumField1
+-- or by ID, both the eRecordLockType value).
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('YESNO', 'Yes', 'Yes', 1)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('YESNO', 'No', 'No', 0)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('ROUNDING_DIRECTION', 'Up', 'Round up', 1)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('ROUNDING_DIRECTION', 'Down', 'Round down', 2)
+INSERT INTO [Param] ([Param], [Code], [Description]) VALUES ('COUNTRY', 'AU', 'Australia')
 SET IDENTITY_INSERT [Param] ON
 INSERT INTO [Param] ([ID], [Param], [Code], [Description], [NumField1]) VALUES (204, 'RECORD_LOCK_TYPE', '204', 'Promotion Price', 204)
 INSERT INTO [Param] ([ID], [Param], [Code], [Description], [NumField1]) VALUES (228, 'RECORD_LOCK_TYPE', '228', 'User', 228)

@@ -602,4 +602,48 @@ Partial Public Class clsPurchaseOrder
 
     End Function
 
+    ''' <summary>
+    ''' Puts the order's lines back on the warehouse's on-order quantities (FcstOnOrderQty when
+    ''' bIsForecast, else OnOrderQty) from the lines as saved now, the counterpart of
+    ''' clsPurchaseOrderLine.GetSQL_RollbackPurchaseOrderLines; a sundry order puts nothing on
+    ''' order. In the caller's open transaction. False on a failure.
+    ''' </summary>
+    Private Shared Function ReApplyCommittments(ByVal typPurchaseOrder As cls_PurchaseOrder, ByVal bIsForecast As Boolean, ByVal typConnection As IConnectionVars) As Boolean
+        Try
+            If typPurchaseOrder.OrderTypeID = clsParamVar.GetID(typConnection, "PURCHASE_ORDER_TYPE", ePurchaseOrderType.SundryOrder) Then Return True
+            Return typConnection.dbcConnector.ExecTransaction(clsPurchaseOrderLine.GetSQL_OnOrderQty("+", typPurchaseOrder.ID, If(bIsForecast, "FcstOnOrderQty", "OnOrderQty")))
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' Fills the order's auto-print instructions: the active instructions flagged IsAutoPrint for
+    ''' its warehouse or for every warehouse (WarehouseID 0), in their sort order, print position 2
+    ''' into _AutoPrintInstruction2 and the others into _AutoPrintInstruction1, one a line.
+    ''' </summary>
+    Public Shared Sub GetPurchaseOrder_AutoPrintInstructions(ByVal typPurchaseOrder As cls_PurchaseOrder, ByVal typConnection As IConnectionVars)
+        Try
+            typPurchaseOrder._AutoPrintInstruction1 = ""
+            typPurchaseOrder._AutoPrintInstruction2 = ""
+            Dim dtsInstructions As DataSet = typConnection.dbcConnector.GetDataSet(clsPurchaseOrderInstruction.GetSQL_PurchaseOrderInstruction(typConnection,
+                " WHERE [Active] = 1 AND [IsAutoPrint] = " & CInt(YesNoType.Yes) & " AND [WarehouseID] IN (0, " & typPurchaseOrder.WarehouseID & ") ORDER BY [Sorting], [ID] "))
+            Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsInstructions)
+                Case TrueFalseErrorType._Error
+                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                Case TrueFalseErrorType._False
+                    For Each drInstruction As DataRow In dtsInstructions.Tables(0).Rows
+                        If Val(drInstruction("PrintPosition").ToString) = 2 Then
+                            typPurchaseOrder._AutoPrintInstruction2 &= If(typPurchaseOrder._AutoPrintInstruction2 = "", "", vbCrLf) & drInstruction("Instruction").ToString
+                        Else
+                            typPurchaseOrder._AutoPrintInstruction1 &= If(typPurchaseOrder._AutoPrintInstruction1 = "", "", vbCrLf) & drInstruction("Instruction").ToString
+                        End If
+                    Next
+            End Select
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+    End Sub
+
 End Class

@@ -141,4 +141,245 @@ Public Class clsPurchaseOrderLine
         Return False
     End Function
 
+    ''' <summary>
+    ''' The SQL that adds (sSign "+") or takes off (sSign "-") the quantity still to come of the
+    ''' order's lines (stock units ordered less received) on the warehouse's on-order quantity
+    ''' of each product ([WMS_ProdWH], column sColumn: OnOrderQty, or FcstOnOrderQty for a forecast).
+    ''' </summary>
+    Public Shared Function GetSQL_OnOrderQty(ByVal sSign As String, ByVal lPurchaseOrderID As Long, ByVal sColumn As String) As String
+        Dim sSQL As String = " UPDATE [WMS_ProdWH] SET [" & sColumn & "] = [WMS_ProdWH].[" & sColumn & "] " & sSign & " [Lines].[SOHQty] " & vbNewLine
+        sSQL &= " FROM [WMS_ProdWH] INNER JOIN ( SELECT [PurchaseOrderLine].[ProductID], [PurchaseOrder].[WarehouseID] " & vbNewLine
+        sSQL &= "      , SUM(CASE WHEN [PurchaseOrderLine].[SOHQtyOrdered] > [PurchaseOrderLine].[SOHQtyReceived] THEN [PurchaseOrderLine].[SOHQtyOrdered] - [PurchaseOrderLine].[SOHQtyReceived] ELSE 0 END) AS [SOHQty] " & vbNewLine
+        sSQL &= "      FROM [PurchaseOrderLine] INNER JOIN [PurchaseOrder] ON [PurchaseOrder].[ID] = [PurchaseOrderLine].[PurchaseOrderID] " & vbNewLine
+        sSQL &= "      WHERE [PurchaseOrderLine].[PurchaseOrderID] = " & lPurchaseOrderID & " AND [PurchaseOrderLine].[ProductID] > 0 " & vbNewLine
+        sSQL &= "      GROUP BY [PurchaseOrderLine].[ProductID], [PurchaseOrder].[WarehouseID] ) AS [Lines] " & vbNewLine
+        sSQL &= "   ON [Lines].[ProductID] = [WMS_ProdWH].[ProductID] AND [Lines].[WarehouseID] = [WMS_ProdWH].[WarehouseID] " & vbNewLine
+        Return sSQL
+    End Function
+
+    ''' <summary>
+    ''' The SQL that takes the order's lines off the warehouse's on-order quantities, as they stood
+    ''' under status lStatusID and order type lOrderTypeID: a forecast's come off FcstOnOrderQty,
+    ''' a received, cancelled or sundry order has none on order. "" when there is nothing to take
+    ''' off or bOnOrderQty is False; a LogCriticalError call on an error.
+    ''' </summary>
+    Public Shared Function GetSQL_RollbackPurchaseOrderLines(ByVal lPurchaseOrderID As Long, ByVal lStatusID As Long, ByVal lOrderTypeID As Long, ByVal typConnection As IConnectionVars,
+                                                             Optional ByVal bOnOrderQty As Boolean = True) As String
+        Try
+            If Not bOnOrderQty Then Return ""
+            If lOrderTypeID = clsParamVar.GetID(typConnection, "PURCHASE_ORDER_TYPE", ePurchaseOrderType.SundryOrder) Then Return ""
+            If lStatusID = CLng(Val(clsPurchaseOrderStatusVar.GetValue(ePurchaseOrderStatus.Receipted, typConnection))) OrElse
+               lStatusID = CLng(Val(clsPurchaseOrderStatusVar.GetValue(ePurchaseOrderStatus.Cancelled, typConnection))) Then Return ""
+            Dim bIsForecast As Boolean = (lStatusID = CLng(Val(clsPurchaseOrderStatusVar.GetValue(ePurchaseOrderStatus.Forecast, typConnection))))
+            Return GetSQL_OnOrderQty("-", lPurchaseOrderID, If(bIsForecast, "FcstOnOrderQty", "OnOrderQty"))
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+            Return "EXEC LogCriticalError '" & System.Reflection.MethodBase.GetCurrentMethod().Name & "'"
+        End Try
+    End Function
+
+    ' The goods cost (local extended cost, with its share of the order's local extra charges when
+    ' bIncludingFreight) and the stock quantity received of each inventory product of the order's
+    ' received lines; promotion lines are left out, as the cost update does.
+    Private Shared Sub GetReceivedCosts(ByVal typPurchaseOrder As cls_PurchaseOrder, ByVal bIncludingFreight As Boolean,
+                                        ByVal dicGoods As Dictionary(Of Long, Decimal), ByVal dicQty As Dictionary(Of Long, Decimal), ByVal dicSOH As Dictionary(Of Long, Decimal))
+        If typPurchaseOrder.PurchaseOrderLines Is Nothing Then Exit Sub
+        For Each typLine As cls_PurchaseOrderLine In typPurchaseOrder.PurchaseOrderLines
+            If typLine.ProductID <= 0 OrElse typLine.QtyReceived = 0 OrElse typLine.PromotionPriceID <> 0 OrElse typLine._NonInventory <> 0 Then Continue For
+            Dim decGoods As Decimal = CDec(typLine.LocalExtendedCost)
+            If bIncludingFreight AndAlso typPurchaseOrder.LocalSubTotal <> 0 Then
+                ' The line's share of the order's extra charges follows its share of the goods cost.
+                decGoods += CDec(typLine.LocalExtendedCost / typPurchaseOrder.LocalSubTotal * typPurchaseOrder.LocalTotalExtraCharges)
+            End If
+            If Not dicGoods.ContainsKey(typLine.ProductID) Then
+                dicGoods.Add(typLine.ProductID, 0) : dicQty.Add(typLine.ProductID, 0) : dicSOH.Add(typLine.ProductID, 0)
+            End If
+            dicGoods(typLine.ProductID) += decGoods
+            dicQty(typLine.ProductID) += CDec(typLine.SOHQtyReceived)
+            dicSOH(typLine.ProductID) = Math.Max(dicSOH(typLine.ProductID), CDec(typLine.CurrentStockOnHand))
+        Next
+    End Sub
+
+    ' The number of decimals of a cost (COST_PRECISION_RESULT; 6 when unset or above 6).
+    Private Shared Function CostPrecision(ByVal typConnection As IConnectionVars) As Integer
+        Dim iPrecision As Integer = CInt(clsClientPreferences.GetClientPrefDefaultID("COST_PRECISION_RESULT", typConnection))
+        If iPrecision <= 0 OrElse iPrecision > 6 Then iPrecision = 6
+        Return iPrecision
+    End Function
+
+    ' The product's stock on hand over all its warehouses now.
+    Private Shared Function GetStockOnHand(ByVal lProductID As Long, ByVal typConnection As IConnectionVars) As Decimal
+        Dim dtsSOH As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT ISNULL(SUM([SOHQty]), 0) AS [SOHQty] FROM [WMS_ProdWH] WHERE [ProductID] = " & lProductID)
+        If typConnection.dbcConnector.DatasetIsEmpty(dtsSOH) <> TrueFalseErrorType._False Then Return 0
+        Return CDec(Val(dtsSOH.Tables(0).Rows(0)("SOHQty").ToString))
+    End Function
+
+    ' Saves decCost as the product's cost from dteEffective on, for this order ([ProductCost]), with
+    ' the other cost parts of the cost then in force; then revalues its stock from decOldCost.
+    Private Shared Function SaveCost(ByVal lProductID As Long, ByVal typPurchaseOrder As cls_PurchaseOrder, ByVal dteEffective As Date, ByVal decOldCost As Decimal,
+                                     ByVal decCost As Decimal, ByVal bProvisional As Boolean, ByVal bReverse As Boolean, ByVal bFromGSTFix As Boolean, ByVal typConnection As IConnectionVars) As Boolean
+        Dim typProductCost As cls_ProductCost = clsProductCost.GetProductCost(dteEffective, lProductID, typConnection.chlHandler, typConnection.prmParameters)
+        typProductCost.ProductID = lProductID
+        typProductCost.CostPrice = decCost
+        typProductCost.EffectiveDate = dteEffective.Date
+        typProductCost.ProvisionalFlag = If(bProvisional, YesNoType.Yes, YesNoType.No)
+        typProductCost.ReferenceTypeID = clsParamVar.GetID(typConnection, "PRODUCT_COST_TYPE", 1)
+        typProductCost.ReferenceID = typPurchaseOrder.ID
+        typProductCost.UserID = typConnection.chlHandler.UserID
+        If Not typConnection.dbcConnector.ExecTransaction(clsProductCost.GetSQL_SaveProductCost(typProductCost, typConnection.chlHandler, typConnection.prmParameters)) Then Return False
+        Return SaveStockRevaluations(lProductID, typPurchaseOrder, decOldCost, decCost, bReverse, bFromGSTFix, typConnection)
+    End Function
+
+    ''' <summary>
+    ''' Weighted average costing of the order's received products ([ProductCost], in the caller's
+    ''' open transaction). With bReverse (the receipt is being cancelled, before its stock comes
+    ''' out) the receipt is taken out of today's average: (cost x stock on hand - goods cost) /
+    ''' (stock on hand - quantity received), from today. Otherwise the receipt's average is worked
+    ''' out again from the cost before its receipt date, the stock on hand the lines recorded
+    ''' (CurrentStockOnHand) and the goods cost: (cost x stock + goods cost) / (stock + quantity
+    ''' received), from the receipt date; bRecalculate keeps the cost final, else it stays
+    ''' provisional until the cost update (bFromGSTFix is handed on to the revaluation). A product
+    ''' whose stock would come to nothing keeps its cost. Each change revalues the stock
+    ''' (SaveStockRevaluations). False on a failure.
+    ''' </summary>
+    Public Shared Function UpdateAverageCost(ByVal typPurchaseOrder As cls_PurchaseOrder, ByVal bReverse As Boolean, ByVal bIncludingFreight As Boolean, ByVal typConnection As IConnectionVars,
+                                             Optional ByVal bFromGSTFix As Boolean = False, Optional ByVal bRecalculate As Boolean = False) As Boolean
+        Try
+            Dim dicGoods As New Dictionary(Of Long, Decimal), dicQty As New Dictionary(Of Long, Decimal), dicSOH As New Dictionary(Of Long, Decimal)
+            GetReceivedCosts(typPurchaseOrder, bIncludingFreight, dicGoods, dicQty, dicSOH)
+            Dim iPrecision As Integer = CostPrecision(typConnection)
+            For Each lProductID As Long In dicGoods.Keys
+                Dim decOldCost, decSOH, decNewCost As Decimal
+                Dim dteEffective As Date
+                If bReverse Then
+                    dteEffective = Today
+                    decOldCost = CDec(clsProductCost.GetProductCost(dteEffective, lProductID, typConnection.chlHandler, typConnection.prmParameters).CostPrice)
+                    decSOH = GetStockOnHand(lProductID, typConnection)
+                    If decSOH - dicQty(lProductID) <= 0 Then Continue For
+                    decNewCost = gcmlFunction.RoundNumber((decOldCost * decSOH - dicGoods(lProductID)) / (decSOH - dicQty(lProductID)), iPrecision)
+                Else
+                    dteEffective = typPurchaseOrder.ReceiptDate
+                    decOldCost = CDec(clsProductCost.GetProductCost(dteEffective.AddDays(-1), lProductID, typConnection.chlHandler, typConnection.prmParameters).CostPrice)
+                    decSOH = dicSOH(lProductID)
+                    If decSOH + dicQty(lProductID) <= 0 Then Continue For
+                    decNewCost = gcmlFunction.RoundNumber((decOldCost * decSOH + dicGoods(lProductID)) / (decSOH + dicQty(lProductID)), iPrecision)
+                End If
+                If Not SaveCost(lProductID, typPurchaseOrder, dteEffective, decOldCost, decNewCost, Not bReverse AndAlso Not bRecalculate, bReverse, bFromGSTFix, typConnection) Then Return False
+            Next
+            Return True
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' Last cost costing of the order's received products ([ProductCost], in the caller's open
+    ''' transaction): the receipt's landed unit cost (goods cost / stock quantity received) from its
+    ''' receipt date, provisional until the cost update; with bReverse (the receipt is being
+    ''' cancelled) the cost before its receipt date comes back from today. Each change revalues the
+    ''' stock. False on a failure.
+    ''' </summary>
+    Public Shared Function UpdateLastCost(ByVal typPurchaseOrder As cls_PurchaseOrder, ByVal bReverse As Boolean, ByVal bIncludingFreight As Boolean, ByVal typConnection As IConnectionVars,
+                                          Optional ByVal bFromGSTFix As Boolean = False) As Boolean
+        Try
+            Dim dicGoods As New Dictionary(Of Long, Decimal), dicQty As New Dictionary(Of Long, Decimal), dicSOH As New Dictionary(Of Long, Decimal)
+            GetReceivedCosts(typPurchaseOrder, bIncludingFreight, dicGoods, dicQty, dicSOH)
+            Dim iPrecision As Integer = CostPrecision(typConnection)
+            For Each lProductID As Long In dicGoods.Keys
+                If dicQty(lProductID) = 0 Then Continue For
+                Dim decReceiptCost As Decimal = gcmlFunction.RoundNumber(dicGoods(lProductID) / dicQty(lProductID), iPrecision)
+                Dim decEarlierCost As Decimal = CDec(clsProductCost.GetProductCost(typPurchaseOrder.ReceiptDate.AddDays(-1), lProductID, typConnection.chlHandler, typConnection.prmParameters).CostPrice)
+                Dim bOK As Boolean
+                If bReverse Then
+                    bOK = SaveCost(lProductID, typPurchaseOrder, Today, decReceiptCost, decEarlierCost, False, True, bFromGSTFix, typConnection)
+                Else
+                    bOK = SaveCost(lProductID, typPurchaseOrder, typPurchaseOrder.ReceiptDate, decEarlierCost, decReceiptCost, True, False, bFromGSTFix, typConnection)
+                End If
+                If Not bOK Then Return False
+            Next
+            Return True
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' Records the revaluation of the product's stock from decOldCost to decNewCost for this order
+    ''' ([WMS_StockRevaluation], a row for each warehouse holding it), in the caller's open
+    ''' transaction; nothing when the cost did not change. bReverse and bFromGSTFix say which
+    ''' costing made the change; the revaluation is the same for both. False on a failure.
+    ''' </summary>
+    Public Shared Function SaveStockRevaluations(ByVal lProductID As Long, ByVal typPurchaseOrder As cls_PurchaseOrder, ByVal decOldCost As Decimal, ByVal decNewCost As Decimal,
+                                                 ByVal bReverse As Boolean, ByVal bFromGSTFix As Boolean, ByVal typConnection As IConnectionVars) As Boolean
+        Try
+            If decOldCost = decNewCost Then Return True
+            Dim typRevaluation As New cls_WMS_StockRevaluation With {.ProductID = lProductID, .PrevCostPrice = decOldCost, .NewCostPrice = decNewCost,
+                                                                    .UpdatedBy = typConnection.chlHandler.UserID, .UpdatedDate = Now, .PurchaseOrderID = typPurchaseOrder.ID}
+            Return clsWMS_StockRevaluation.InsertStockRevaluationForAllWarehouses(typRevaluation, typConnection)
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' The SQL that carries the product's new landed unit cost on the order's lines
+    ''' (LocalLandedUnitCost) to the sales order the purchase order was raised for
+    ''' (PurchaseOrder.SalesOrderID): that order's lines of the product take it as their UnitCost,
+    ''' unless their cost was entered by hand (ManualCost). "" when the order has no sales order.
+    ''' </summary>
+    Public Shared Function GetSQL_UpdateRelatedTablesAfterCostChange(ByVal typPurchaseOrder As cls_PurchaseOrder, ByVal lProductID As Long, ByVal typConnection As IConnectionVars) As String
+        Try
+            If typPurchaseOrder.SalesOrderID <= 0 Then Return ""
+            Dim sSQL As String = " UPDATE [SalesOrderLine] SET [UnitCost] = [POL].[LocalLandedUnitCost] " & vbNewLine
+            sSQL &= " FROM [SalesOrderLine] INNER JOIN ( SELECT MAX([LocalLandedUnitCost]) AS [LocalLandedUnitCost] FROM [PurchaseOrderLine] " & vbNewLine
+            sSQL &= "      WHERE [PurchaseOrderID] = " & typPurchaseOrder.ID & " AND [ProductID] = " & lProductID & " ) AS [POL] ON 1 = 1 " & vbNewLine
+            sSQL &= " WHERE [SalesOrderLine].[SalesOrderID] = " & typPurchaseOrder.SalesOrderID & " AND [SalesOrderLine].[ProductID] = " & lProductID & vbNewLine
+            sSQL &= " AND ISNULL([SalesOrderLine].[ManualCost], 0) = 0 " & vbNewLine
+            Return sSQL
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+            Return "EXEC LogCriticalError '" & System.Reflection.MethodBase.GetCurrentMethod().Name & "'"
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' For a stock transfer order (raised against the sending warehouse's sales order,
+    ''' PurchaseOrder.SalesOrderID): the stock the transfer sent but the receiving warehouse did not
+    ''' receive (each line's stock quantity ordered less received) goes back into the sending
+    ''' warehouse, into the bin of its product warehouse, as a stock adjustment; with bReverse (the
+    ''' receipt is being cancelled) that adjustment is taken back out. Stock levels follow, negative
+    ''' only with bAllowNegative. In the caller's open transaction. False on a failure; True when
+    ''' nothing differs.
+    ''' </summary>
+    Public Shared Function CreateStockTransferAdjustTransactions(ByVal typPurchaseOrder As cls_PurchaseOrder, ByVal typConnection As IConnectionVars,
+                                                                 ByVal bAllowNegative As Boolean, ByVal bReverse As Boolean) As Boolean
+        Try
+            If typPurchaseOrder.SalesOrderID <= 0 OrElse typPurchaseOrder.PurchaseOrderLines Is Nothing Then Return True
+            Dim dtsSalesOrder As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [WarehouseID] FROM [SalesOrder] WHERE [ID] = " & typPurchaseOrder.SalesOrderID)
+            If typConnection.dbcConnector.DatasetIsEmpty(dtsSalesOrder) <> TrueFalseErrorType._False Then Return True
+            Dim lSendingWarehouseID As Long = CLng(Val(dtsSalesOrder.Tables(0).Rows(0)("WarehouseID").ToString))
+            Dim lstTransactions As New List(Of cls_WMS_StockTransaction)
+            For Each typLine As cls_PurchaseOrderLine In typPurchaseOrder.PurchaseOrderLines
+                Dim dDifference As Double = typLine.SOHQtyOrdered - typLine.SOHQtyReceived
+                If typLine.ProductID <= 0 OrElse typLine._NonInventory <> 0 OrElse dDifference = 0 Then Continue For
+                If bReverse Then dDifference = -dDifference
+                Dim typProdWH As cls_WMS_ProdWH = clsProductWarehouse.GetWMS_ProdWH(typConnection, " WHERE PrincipalID = -1 AND WarehouseID = " & lSendingWarehouseID & " AND ProductID = " & typLine.ProductID, False)
+                lstTransactions.Add(New cls_WMS_StockTransaction With {
+                    .PrincipalID = typPurchaseOrder.PrincipalID, .ProductID = typLine.ProductID, .WarehouseID = lSendingWarehouseID, .BinLocationID = typProdWH.BinLocationID,
+                    .Qty = CDec(dDifference), .TransactionQty = If(typLine._UOMConvQty = 0, dDifference, dDifference / typLine._UOMConvQty), .UOMID = typLine.ProductUOMID,
+                    .TransactionDate = Now, .DocumentDate = typPurchaseOrder.ReceiptDate, .TransactionType = StockTransType.STOCKADJUST,
+                    .ReferenceID = typPurchaseOrder.ID, .ReferenceDetailLineID = typLine.ID, .UserID = typConnection.chlHandler.UserID})
+            Next
+            If lstTransactions.Count = 0 Then Return True
+            If Not clsStockTransaction.InsertStockTransactions(lstTransactions, typConnection) Then Return False
+            Return clsProductWarehouseBatchBin.UpdateStockLevels(lstTransactions, typConnection, bAllowNegative, False, False)
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return False
+    End Function
+
 End Class

@@ -9,6 +9,20 @@ Imports LANTAVIA.Interfaces
 ''' executed in a single database transaction.
 ''' </summary>
 Public Class clsRMS_Transfers
+
+  ''' <summary>
+  ''' How a transfer takes the record's descendants along ([RMS_Transfers].[Descendants]): not at
+  ''' all, all qualifying descendants, those at the selected old location, a descendant transfer
+  ''' still open (Partial_Completion) or one completed with its parent.
+  ''' </summary>
+  Public Enum Descendants
+    None = 0
+    All_Records = 1
+    Multiple_Locations_Selected = 2
+    Partial_Completion = 3
+    Completed = 4
+  End Enum
+
 #Region " Populate Entities "
   Public Shared Function Populate_RMS_Transfers(ByVal dtsDataset As DataSet, ByVal typConnection As IConnectionVars, Optional ByVal lRow As Long = 0) As cls_RMS_Transfers
     Dim typRMS_Transfers As New cls_RMS_Transfers

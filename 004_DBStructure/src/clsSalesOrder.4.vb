@@ -505,4 +505,166 @@ Partial Public Class clsSalesOrder
 
 #End Region
 
+    ''' <summary>
+    ''' Moves the order's shipped stock into the WMS warehouse (or, with bReverse, back out of it)
+    ''' under the customer's principal (_WMSPrincipalID): one transaction for each batch line of
+    ''' the order, on the principal's WMS product (Product.WMSProductID) in the order's warehouse,
+    ''' into the bin of that product warehouse, for the batch line's stock quantity shipped; then
+    ''' the stock levels follow. This is the stock CheckStockLevelsInWMSForReversal checks. In the
+    ''' caller's open transaction. False on a failure; True when there is nothing to move.
+    ''' </summary>
+    Private Shared Function CreateStockInWMS(ByVal typSalesOrder As cls_SalesOrder, ByVal typConnection As IConnectionVars, ByVal bReverse As Boolean) As Boolean
+        Try
+            Dim sSQL As String = " SELECT [SalesOrderBatchDetail].[ID], [SalesOrderBatchDetail].[SerialBatch], [SalesOrderBatchDetail].[GradeID], [SalesOrderBatchDetail].[UseByDate] " &
+                                 " , [SalesOrderBatchDetail].[MfgDate], [SalesOrderBatchDetail].[SOHQtyShipped], [SalesOrderLine].[ProductUOMID], [SalesOrderBatchDetail].[QtyShipped] " &
+                                 " , [Product].[WMSProductID], ISNULL([WMS_ProdWH].[BinLocationID], 0) AS [BinLocationID] " &
+                                 " FROM [SalesOrderBatchDetail] INNER JOIN [SalesOrderLine] ON [SalesOrderLine].[ID] = [SalesOrderBatchDetail].[SalesOrderLineID] " &
+                                 " INNER JOIN [Product] ON [Product].[ID] = [SalesOrderLine].[ProductID] " &
+                                 " LEFT JOIN [WMS_ProdWH] ON [WMS_ProdWH].[ProductID] = [Product].[WMSProductID] AND [WMS_ProdWH].[WarehouseID] = " & typSalesOrder.WarehouseID &
+                                 "      AND [WMS_ProdWH].[PrincipalID] = " & typSalesOrder._WMSPrincipalID &
+                                 " WHERE [SalesOrderLine].[SalesOrderID] = " & typSalesOrder.ID & " AND [SalesOrderBatchDetail].[SOHQtyShipped] <> 0 AND [Product].[WMSProductID] > 0 "
+            Dim dtsBatches As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+            Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsBatches)
+                Case TrueFalseErrorType._Error
+                    typConnection.chlHandler.Err_Handler(GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
+                    Return False
+                Case TrueFalseErrorType._True
+                    Return True
+            End Select
+            Dim dSign As Double = If(bReverse, -1, 1)
+            Dim lstTransactions As New List(Of cls_WMS_StockTransaction)
+            For Each drBatch As DataRow In dtsBatches.Tables(0).Rows
+                Dim typTransaction As New cls_WMS_StockTransaction
+                With typTransaction
+                    .PrincipalID = typSalesOrder._WMSPrincipalID
+                    .ProductID = CLng(drBatch("WMSProductID"))
+                    .WarehouseID = typSalesOrder.WarehouseID
+                    .BinLocationID = CLng(drBatch("BinLocationID"))
+                    .Serial_Batch = drBatch("SerialBatch").ToString
+                    .GradeID = CLng(Val(drBatch("GradeID").ToString))
+                    If Not IsDBNull(drBatch("UseByDate")) Then .UseByDate = CDate(drBatch("UseByDate"))
+                    If Not IsDBNull(drBatch("MfgDate")) Then .MfgDate = CDate(drBatch("MfgDate"))
+                    .Qty = CDec(dSign * Val(drBatch("SOHQtyShipped").ToString))
+                    .TransactionQty = dSign * Val(drBatch("QtyShipped").ToString)
+                    .UOMID = CLng(Val(drBatch("ProductUOMID").ToString))
+                    .TransactionDate = Now()
+                    .DocumentDate = typSalesOrder.DespatchDate
+                    .TransactionType = If(bReverse, StockTransType.REVERSEDESPATCH, StockTransType.STOCKRECEIPT)
+                    .ReferenceID = typSalesOrder.ID
+                    .ReferenceDetailLineID = CLng(drBatch("ID"))
+                    .UserID = typConnection.chlHandler.UserID()
+                End With
+                lstTransactions.Add(typTransaction)
+            Next
+            Dim bResult As Boolean = clsStockTransaction.InsertStockTransactions(lstTransactions, typConnection)
+            If bResult Then bResult = clsProductWarehouseBatchBin.UpdateStockLevels(lstTransactions, typConnection, False, False, False)
+            Return bResult
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' Cancels the sales order: its commitments come off stock under its current status and its
+    ''' operational and financial status become Cancelled. An order already cancelled is refused
+    ''' (with a message unless bSilent). With bWithinTxn the SQL runs in the caller's open
+    ''' transaction, otherwise in its own. True when the order is cancelled.
+    ''' </summary>
+    Public Shared Function CancelSalesOrder(ByVal lSalesOrderID As Long, ByVal typConnection As IConnectionVars, ByVal bWithinTxn As Boolean, ByVal bSilent As Boolean) As Boolean
+        Dim bResult As Boolean = False
+        Try
+            Dim typSalesOrder As cls_SalesOrder = GetSalesOrder(lSalesOrderID, typConnection, True)
+            If typSalesOrder.ID = 0 Then Return False
+            Dim lCancelledOpStatusID As Long = clsSalesOrderPhysicalStatusVariables.GetStatusID(eSalesOrdPhysicalStatus.Cancelled, typConnection)
+            If typSalesOrder.OperationalStatusID = lCancelledOpStatusID Then
+                If Not bSilent Then typConnection.chlHandler.MLMsg_Handler("CancelSalesOrder_1", MsgBoxStyle.Exclamation)
+                Return False
+            End If
+            Dim lCancelledFinStatusID As Long = typConnection.prmParameters.GetParamID("SALES_ORDER_FINANCIAL_STATUS", SearchParam_Types.Value, eSalesOrdFinancialStatus.Cancelled,
+                                                                                      SearchParam_SortByTypes.SortBy_Value)
+            Dim sSQL As String = clsSalesOrderLine.GetSQL_RollbackCommitments(lSalesOrderID, 0, typSalesOrder.OperationalStatusID, typConnection, True, False) & vbNewLine
+            sSQL &= " UPDATE [SalesOrder] SET [OperationalStatusID] = @OpStatusID, [FinancialStatusID] = @FinStatusID, [LastUserID] = @UserID, [LastUpdated] = GETDATE() WHERE [ID] = @ID "
+            Dim htParameters As New Hashtable From {{"@OpStatusID", lCancelledOpStatusID}, {"@FinStatusID", lCancelledFinStatusID},
+                                                    {"@UserID", typConnection.chlHandler.UserID()}, {"@ID", lSalesOrderID}}
+            If bWithinTxn Then Return typConnection.dbcConnector.ExecTransaction(sSQL, htParameters)
+            bResult = typConnection.dbcConnector.BeginTransaction()
+            If bResult Then bResult = typConnection.dbcConnector.ExecTransaction(sSQL, htParameters)
+            If bResult Then bResult = typConnection.dbcConnector.CommitTransaction()
+            If Not bResult Then
+                typConnection.dbcConnector.RollbackTransaction()
+                If typConnection.dbcConnector.GetErrorException() IsNot Nothing Then
+                    typConnection.chlHandler.Err_Handler(GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
+                    typConnection.dbcConnector.ClearErrorException()
+                End If
+            End If
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            If Not bWithinTxn Then typConnection.dbcConnector.RollbackTransaction()
+            bResult = False
+        End Try
+        Return bResult
+    End Function
+
+    ''' <summary>
+    ''' Raises the return consignment of the sales order: picked up from the order's destination
+    ''' (its receiver, address, contact and area) on the order's delivery date and taken back to the
+    ''' order's warehouse (the warehouse's sender / receiver), for the debtor, referenced by the
+    ''' order number, with a line for each order line (its quantity as items, its product and
+    ''' description); both statuses Raised. lReturnRequestID, when set, links the return request.
+    ''' bBookingSystem and bUseTransaction (the caller's open transaction) are handed on to
+    ''' clsConsignment.InsertConsignment. The new consignment's ID, 0 on a failure.
+    ''' </summary>
+    Public Shared Function CreateReturnConsignment(ByVal typSalesOrder As cls_SalesOrder, ByVal bBookingSystem As Boolean, ByVal bUseTransaction As Boolean,
+                                                   ByVal typConnection As IConnectionVars, ByVal lReturnRequestID As Long) As Long
+        Try
+            Dim typWarehouse As cls_WMS_Warehouse = clsWarehouse_Cached.GetWarehouse(typSalesOrder.WarehouseID, typConnection)
+            Dim typReceiver As cls_SenderReceiver = clsSenderReceiver.GetSenderReceiver(typWarehouse.SenderReceiverID, typConnection)
+            Dim typConsignment As New cls_TMS_Consignment
+            With typConsignment
+                .Consignment_Date = Today
+                .Consignment_Reference = typSalesOrder.OrderNo
+                .DebtorID = typSalesOrder.CustomerID
+                .SenderID = typSalesOrder.DestinationID
+                .SenderName = typSalesOrder.DestinationName
+                .SenderContactName = typSalesOrder.DestinationContactName
+                .SenderTelephoneNo = typSalesOrder.DestinationTelephoneNo
+                .SenderAddress = typSalesOrder.DestinationAddress
+                .SenderAddressID = typSalesOrder.DestinationAddressID
+                .SenderAreaID = typSalesOrder.DestinationAreaID
+                .SenderManAddress = typSalesOrder.DestinationManAddress
+                .PickupFlag = 1
+                .PickupDate = If(typSalesOrder.DeliveryDate = Nothing, Today, typSalesOrder.DeliveryDate)
+                .ReceiverID = typReceiver.ID
+                .ReceiverName = typReceiver.Name
+                .ReceiverContactName = typReceiver.ContactPerson
+                .ReceiverAddress = typReceiver.Address
+                .ReceiverAddressID = typReceiver.Address.ID
+                .ReceiverAreaID = typReceiver.PickupDeliveryAreaID
+                .DeliveryFlag = 1
+                .DeliveryDate = .PickupDate
+                .ReturnRequestID = lReturnRequestID
+                .FinancialStatusID = CLng(Val(clsConsignmentFinancialStatusVar.GetValue(eConsignFinStatus.Raised, ReturnTypes.ID, typConnection)))
+                .PhysicalStatusID = CLng(Val(clsConsignmentStatusVar.GetValue(eConsignOperStatus.Raised, ReturnTypes.ID, typConnection)))
+                .EnteredByID = typConnection.chlHandler.UserID
+                .DateEntered = Now()
+                .LastUserID = typConnection.chlHandler.UserID
+                .LastUpdated = Now()
+                Dim lstLines As New List(Of cls_TMS_ConsignmentLine)
+                If typSalesOrder.SalesOrderLines IsNot Nothing Then
+                    For Each typLine As cls_SalesOrderLine In typSalesOrder.SalesOrderLines
+                        If typLine Is Nothing Then Continue For
+                        lstLines.Add(New cls_TMS_ConsignmentLine With {.LineNumber = CStr(lstLines.Count + 1), .ProductID = typLine.ProductID,
+                                                                        .Items = CDec(typLine.QtyOrdered), .Description = typLine._ProductDesc})
+                    Next
+                End If
+                .ConsignmentLines = lstLines.ToArray
+            End With
+            If clsConsignment.InsertConsignment(typConsignment, typConnection, bUseTransaction, bBookingSystem) Then Return typConsignment.ID
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return 0
+    End Function
+
 End Class

@@ -772,4 +772,50 @@ Partial Public Class clsSalesOrder
 
 #End Region
 
+    ''' <summary>
+    ''' Reprices the order's lines that carry a promotion (PromotionPriceID) on its order date: a
+    ''' promotion no longer active or outside its dates is taken off the line (with its
+    ''' percentage discount); an active percentage promotion gives the line its discount. Each
+    ''' line's discount, extension, tax and total and the order's subtotal, tax and total are then
+    ''' worked out again from quantity, unit price, discount and tax rate, as the back order does.
+    ''' </summary>
+    Private Shared Sub CalculatePromotionPrices(ByVal typSalesOrder As cls_SalesOrder, ByVal typConnection As IConnectionVars)
+        Try
+            If typSalesOrder.SalesOrderLines Is Nothing Then Exit Sub
+            Dim decSubTotal, decTax As Decimal
+            For Each typLine As cls_SalesOrderLine In typSalesOrder.SalesOrderLines
+                If typLine.PromotionPriceID > 0 Then
+                    Dim typPromotion As cls_PromotionPrice = clsPromotionPrice.GetPromotionPrice(typLine.PromotionPriceID, typConnection)
+                    Dim bValid As Boolean = typPromotion.ID > 0 AndAlso typPromotion.Active = YesNoType.Yes AndAlso
+                                            typSalesOrder.OrderDate.Date >= typPromotion.EffectiveDate.Date AndAlso
+                                            (typPromotion.EndDate = Nothing OrElse typSalesOrder.OrderDate.Date <= typPromotion.EndDate.Date)
+                    If Not bValid Then
+                        If typPromotion.IsPercentageDiscount = YesNoType.Yes Then typLine.DiscPercentage = 0
+                        typLine.PromotionPriceID = 0
+                    ElseIf typPromotion.IsPercentageDiscount = YesNoType.Yes Then
+                        typLine.DiscPercentage = typPromotion.Discount
+                    End If
+                End If
+                Dim decExtension As Decimal = gcmlFunction.RoundNumber(CDec(typLine.QtyOrdered) * typLine.UnitPrice, -1)
+                Dim decDiscount As Decimal = 0
+                If typLine.DiscPercentage <> 0 Then
+                    decDiscount = gcmlFunction.RoundNumber(decExtension * CDec(typLine.DiscPercentage / 100), -1)
+                    decExtension = gcmlFunction.RoundNumber(decExtension - decDiscount, -1)
+                End If
+                Dim decLineTax As Decimal = gcmlFunction.RoundNumber(decExtension * CDec(typLine.TaxRate / 100), -1)
+                typLine.DiscountAmount = decDiscount
+                typLine.LineExtension = decExtension
+                typLine.Tax = decLineTax
+                typLine.LineTotal = gcmlFunction.RoundNumber(decExtension + decLineTax, -1)
+                decSubTotal += decExtension
+                decTax += decLineTax
+            Next
+            typSalesOrder.SubTotal = decSubTotal
+            typSalesOrder.Tax = decTax
+            typSalesOrder.TotalAmount = decSubTotal + decTax
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+    End Sub
+
 End Class

@@ -163,4 +163,113 @@ Public Class clsSalesOrderLine
         Return bResult
     End Function
 
+    ''' <summary>
+    ''' Whether an order in this operational status holds stock against its lines, and on which
+    ''' quantity of [WMS_ProdWH]: a forecast order on FcstCommittedQty, a quote, a cancelled,
+    ''' despatched, delivered or invoiced order on none, any other on CommittedQty ("" when none).
+    ''' The code holds no rule for this: it is the plainest reading of the callers (commitments
+    ''' rolled back under the old status and re-applied under the new one).
+    ''' </summary>
+    Private Shared Function CommittedColumn(ByVal lStatusID As Long, ByVal typConnection As IConnectionVars) As String
+        Select Case clsSalesOrderPhysicalStatusVariables.GetEnumValue(lStatusID, typConnection)
+            Case eSalesOrdPhysicalStatus.Forecast
+                Return "FcstCommittedQty"
+            Case eSalesOrdPhysicalStatus.Quote, eSalesOrdPhysicalStatus.Cancelled, eSalesOrdPhysicalStatus.Despatched,
+                 eSalesOrdPhysicalStatus.Delivered, eSalesOrdPhysicalStatus.Invoiced
+                Return ""
+            Case Else
+                Return "CommittedQty"
+        End Select
+    End Function
+
+    ' The SQL that adds (sSign "+") or takes off (sSign "-") the outstanding stock quantity of the
+    ' order's lines (one line when lSalesOrderLineID > 0) on the product warehouse's committed
+    ' quantity and, with bBatches, on the batches' [WMS_ProdWHBatch].[CommittedQty].
+    Private Shared Function GetSQL_Commitments(ByVal sSign As String, ByVal lSalesOrderID As Long, ByVal lSalesOrderLineID As Long, ByVal lStatusID As Long,
+                                               ByVal typConnection As IConnectionVars, ByVal bProductWarehouse As Boolean, ByVal bBatches As Boolean) As String
+        Dim sColumn As String = CommittedColumn(lStatusID, typConnection)
+        If sColumn = "" Then Return ""
+        Dim sLineCondition As String = " WHERE [SalesOrderLine].[SalesOrderID] = " & lSalesOrderID & " AND [SalesOrder].[IsCreditNote] <> " & CInt(YesNoType.Yes)
+        If lSalesOrderLineID > 0 Then sLineCondition &= " AND [SalesOrderLine].[ID] = " & lSalesOrderLineID
+        Dim sSQL As String = ""
+        If bProductWarehouse Then
+            sSQL &= " UPDATE [WMS_ProdWH] SET [" & sColumn & "] = [WMS_ProdWH].[" & sColumn & "] " & sSign & " [Lines].[SOHQty] " & vbNewLine
+            sSQL &= " FROM [WMS_ProdWH] INNER JOIN ( SELECT [SalesOrderLine].[ProductID], [SalesOrderLine].[WarehouseID] " & vbNewLine
+            sSQL &= "      , SUM(CASE WHEN [SalesOrderLine].[SOHQtyOrdered] > [SalesOrderLine].[SOHQtyShipped] THEN [SalesOrderLine].[SOHQtyOrdered] - [SalesOrderLine].[SOHQtyShipped] ELSE 0 END) AS [SOHQty] " & vbNewLine
+            sSQL &= "      FROM [SalesOrderLine] INNER JOIN [SalesOrder] ON [SalesOrder].[ID] = [SalesOrderLine].[SalesOrderID] " & sLineCondition & vbNewLine
+            sSQL &= "      GROUP BY [SalesOrderLine].[ProductID], [SalesOrderLine].[WarehouseID] ) AS [Lines] " & vbNewLine
+            sSQL &= "   ON [Lines].[ProductID] = [WMS_ProdWH].[ProductID] AND [Lines].[WarehouseID] = [WMS_ProdWH].[WarehouseID] " & vbNewLine
+        End If
+        If bBatches Then
+            sSQL &= " UPDATE [WMS_ProdWHBatch] SET [CommittedQty] = [WMS_ProdWHBatch].[CommittedQty] " & sSign & " [Batches].[SOHQty] " & vbNewLine
+            sSQL &= " FROM [WMS_ProdWHBatch] INNER JOIN ( SELECT [SalesOrderBatchDetail].[SerialBatchID] " & vbNewLine
+            sSQL &= "      , SUM(CASE WHEN [SalesOrderBatchDetail].[SOHQtyOrdered] > [SalesOrderBatchDetail].[SOHQtyShipped] THEN [SalesOrderBatchDetail].[SOHQtyOrdered] - [SalesOrderBatchDetail].[SOHQtyShipped] ELSE 0 END) AS [SOHQty] " & vbNewLine
+            sSQL &= "      FROM [SalesOrderBatchDetail] INNER JOIN [SalesOrderLine] ON [SalesOrderLine].[ID] = [SalesOrderBatchDetail].[SalesOrderLineID] " & vbNewLine
+            sSQL &= "      INNER JOIN [SalesOrder] ON [SalesOrder].[ID] = [SalesOrderLine].[SalesOrderID] " & sLineCondition & vbNewLine
+            sSQL &= "      GROUP BY [SalesOrderBatchDetail].[SerialBatchID] ) AS [Batches] ON [Batches].[SerialBatchID] = [WMS_ProdWHBatch].[ID] " & vbNewLine
+        End If
+        Return sSQL
+    End Function
+
+    ''' <summary>
+    ''' The SQL that takes the order's commitments (one line's when lSalesOrderLineID > 0) off
+    ''' stock for an order in status lStatusID: on [WMS_ProdWH] with bProductWarehouse, on the
+    ''' batches with bBatches. "" when that status commits nothing; a LogCriticalError call on an error.
+    ''' </summary>
+    Public Shared Function GetSQL_RollbackCommitments(ByVal lSalesOrderID As Long, ByVal lSalesOrderLineID As Long, ByVal lStatusID As Long, ByVal typConnection As IConnectionVars,
+                                                      Optional ByVal bProductWarehouse As Boolean = True, Optional ByVal bBatches As Boolean = False) As String
+        Try
+            Return GetSQL_Commitments("-", lSalesOrderID, lSalesOrderLineID, lStatusID, typConnection, bProductWarehouse, bBatches)
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+            Return "EXEC LogCriticalError '" & System.Reflection.MethodBase.GetCurrentMethod().Name & "'"
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Puts the order's commitments back on stock for status lStatusID from its lines as saved now
+    ''' (the counterpart of GetSQL_RollbackCommitments), in the open transaction when there is one.
+    ''' False on a failure.
+    ''' </summary>
+    Public Shared Function ReApplyCommittments(ByVal lSalesOrderID As Long, ByVal lStatusID As Long, ByVal typConnection As IConnectionVars) As Boolean
+        Try
+            Dim sSQL As String = GetSQL_Commitments("+", lSalesOrderID, 0, lStatusID, typConnection, True, False)
+            If sSQL = "" Then Return True
+            If typConnection.dbcConnector.IsInTransaction Then Return typConnection.dbcConnector.ExecTransaction(sSQL)
+            Return typConnection.dbcConnector.ExecSQL(sSQL)
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' Moves the lines typSalesOrder holds to warehouse lNewWarehouseID in the caller's open
+    ''' transaction: their commitments come off the old warehouse, the lines take the new one, their
+    ''' batch / bin lines (bins of the old warehouse) are removed, and the commitments go on the new
+    ''' warehouse. False on the first failure.
+    ''' </summary>
+    Public Shared Function MoveSalesOrderLines(ByVal typSalesOrder As cls_SalesOrder, ByVal lNewWarehouseID As Long, ByVal typConnection As IConnectionVars) As Boolean
+        Dim bResult As Boolean = True
+        Try
+            For Each typLine As cls_SalesOrderLine In typSalesOrder.SalesOrderLines
+                Dim sSQL As String = GetSQL_Commitments("-", typSalesOrder.ID, typLine.ID, typSalesOrder.OperationalStatusID, typConnection, True, False) & vbNewLine
+                sSQL &= " DELETE FROM [SalesOrderBatchDetail] WHERE [SalesOrderLineID] = @LineID " & vbNewLine
+                sSQL &= " UPDATE [SalesOrderLine] SET [WarehouseID] = @WarehouseID WHERE [ID] = @LineID " & vbNewLine
+                bResult = typConnection.dbcConnector.ExecTransaction(sSQL, New Hashtable From {{"@LineID", typLine.ID}, {"@WarehouseID", lNewWarehouseID}})
+                If bResult Then
+                    sSQL = GetSQL_Commitments("+", typSalesOrder.ID, typLine.ID, typSalesOrder.OperationalStatusID, typConnection, True, False)
+                    If sSQL <> "" Then bResult = typConnection.dbcConnector.ExecTransaction(sSQL)
+                End If
+                If Not bResult Then Exit For
+                typLine.WarehouseID = lNewWarehouseID
+                typLine.BatchDetailLines.Clear()
+            Next
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+            bResult = False
+        End Try
+        Return bResult
+    End Function
+
 End Class

@@ -29,4 +29,24 @@ Public Class clsStocktake
         Return False
     End Function
 
+    ''' <summary>
+    ''' Groups packaged stock on the stocktake lines view: a line of a package (PackageID above 0)
+    ''' is counted as the package, whole. Unless bPostCountStockDisplay (the counted figures from
+    ''' the database are being shown), such a line shows its original quantity (SOHQty) as its
+    ''' counted quantity (CountQty). Views without these columns are left as they are.
+    ''' </summary>
+    Public Shared Sub ProcessPackagedStock(ByVal dvView As DataView, ByVal bPostCountStockDisplay As Boolean, ByVal typConnection As IConnectionVars)
+        Try
+            If bPostCountStockDisplay OrElse dvView Is Nothing OrElse dvView.Table Is Nothing Then Exit Sub
+            With dvView.Table.Columns
+                If Not (.Contains("PackageID") AndAlso .Contains("SOHQty") AndAlso .Contains("CountQty")) Then Exit Sub
+            End With
+            For Each drvLine As DataRowView In dvView
+                If Val(drvLine("PackageID").ToString) > 0 Then drvLine.Row("CountQty") = drvLine.Row("SOHQty")
+            Next
+        Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        End Try
+    End Sub
+
 End Class

@@ -20,7 +20,7 @@ namespace LANTAVIA.Entities
         public long LastUpdatedByID { get; set; }
         public string Notes { get; set; } = "";
         public double OverheadHours { get; set; }
-        public double UpdateProductCost { get; set; }
+        public cls_UpdateProductCost UpdateProductCost { get; set; } = new cls_UpdateProductCost();
         public long WarehouseID { get; set; }
         public bool _MakeOldInactive { get; set; }
         public double _OrigHours { get; set; }

@@ -217,7 +217,7 @@ Public Class LANTAVIA_DX_Textbox_Advanced
 
     Private Function IsSelectOnly() As Boolean
         Select Case _eMode
-            Case DisplayMode.ReadOnly, DisplayMode.Browse, DisplayMode.ListBoxOnly, DisplayMode.ListBoxSelectionOnly, DisplayMode.SelectMode, DisplayMode.RESTRICTSELECT
+            Case DisplayMode.ReadOnly, DisplayMode.Browse, DisplayMode.ListBoxSelectionOnly, DisplayMode.SelectMode, DisplayMode.RESTRICTSELECT
                 Return True
         End Select
         Return False

@@ -1,5 +1,4 @@
 Imports Client
-Imports LANTAVIA.Enums
 
 ''' <summary>
 ''' The security screens as a user works them: the client's start (Mod_Start) on a new stand-in
@@ -76,11 +75,11 @@ Public Class SecurityJobTests
     <Fact>
     Public Sub User_AddedEditedGivenWarehouseAndGroup_Deactivated_ShowsSoAfterRestart()
         With gtypConnection.dbcConnector
-            Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description]) VALUES ('COUNTRY', 'AU', 'Australia')"))
             Assert.True(.ExecSQL("INSERT INTO [UserGroup] ([Code], [Description]) VALUES ('CLERKS', 'Clerks')"))
             Assert.True(.ExecSQL("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES ('MAIN', 'Main store')"))
         End With
         Dim frmUser As Form = Open("mnuadduser")
+        Assert.False(Ctl(frmUser, "txtUsername").Properties.ReadOnly)
         Ctl(frmUser, "txtUsername").Text = "jsmith"
         Ctl(frmUser, "txtPassword").Text = "pass1234"
         Ctl(frmUser, "txtConfPassword").Text = "pass1234"

@@ -75,7 +75,7 @@ Public Class ClientTests
             Dim dtpFrom As DateTimePicker = frmLog.Controls.Find("dtpFrom", True).Single
             dtpFrom.Visible = True
             dtpFrom.Value = Today.AddDays(1)
-            Assert.DoesNotContain("second entry", lstShown() & "|" & dtpFrom.Visible & "|" & LogSystem.gchlHandler.GetMessageHistory() & gchlHandler.GetMessageHistory())
+            Assert.DoesNotContain("second entry", lstShown())
             frmLog.Close()
         End Using
     End Sub

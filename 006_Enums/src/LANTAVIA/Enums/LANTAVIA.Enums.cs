@@ -1079,9 +1079,10 @@ namespace LANTAVIA.Enums
         UserID = 1,
         UserGroupID = 2,
         // Names the callers use for the members above.
-        enumUserID = UserID,
-        // Names the callers use for the members above.
-        SearchByUser = UserID, SearchByUserGroup = UserGroupID, UserGroup = UserGroupID
+        // The member names the kind of ID in SearchKey: a user ID finds that user's groups, a
+        // group ID finds that group's users (007 Mod_User_UserGroup.GetUser_UserGroupDetail).
+        enumUserID = UserID, SearchByUserGroup = UserID,
+        SearchByUser = UserGroupID, UserGroup = UserGroupID
     }
 
     /// <summary>

@@ -17,7 +17,9 @@ namespace LANTAVIA.Enums
         // Names the callers use for the members above.
         Function_Button = Function, WEBMENU = WebMenuFunction, WebAll = WebSecurityFunction,
         ClientMenu = ClientManagedFunction,
-        // Further function types the security screens list; their numbers are this file's own.
-        FunctionGroup = 3, ConfigAccess = 4, ICSMENU = 5, NotHidden = 6
+        // Names the security screens list functions by: the menu functions that rows hold.
+        ConfigAccess = MenuFunction, ICSMENU = MenuFunction, NotHidden = MenuFunction,
+        // Compared only in clsFunction; their numbers are this file's own.
+        FunctionGroup = 3
     }
 }
