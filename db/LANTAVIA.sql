@@ -1306,6 +1306,221 @@ CREATE TABLE [WMS_BinClass] (
 )
 GO
 
+-- ---------------------------------------------------------------- Warehouse: purchase credits and requests, transfers, a customer's stock messages (004_DBStructure)
+
+CREATE TABLE [PurchaseCredit] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [Charged] int NOT NULL DEFAULT 0,
+    [ReceiverName] nvarchar(255) NULL,
+    [RequestPrinted] int NOT NULL DEFAULT 0,
+    [CreditNo] nvarchar(255) NULL,
+    [CreditDate] datetime NULL,
+    [ReceiverContactName] nvarchar(255) NULL,
+    [DeliverByDate] datetime NULL,
+    [Reference] nvarchar(255) NULL,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [RequestedByID] bigint NOT NULL DEFAULT 0,
+    [ReasonID] bigint NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [PurchaseOrderID] bigint NOT NULL DEFAULT 0,
+    [Instructions] nvarchar(255) NULL,
+    [SubTotal] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalExtraCharges] float NOT NULL DEFAULT 0,
+    [Tax] float NOT NULL DEFAULT 0,
+    [TotalAmount] float NOT NULL DEFAULT 0,
+    [CarrierID] bigint NOT NULL DEFAULT 0,
+    [DespatchDocketPrinted] int NOT NULL DEFAULT 0,
+    [PickingSlipPrinted] int NOT NULL DEFAULT 0,
+    [DespatchDate] datetime NULL,
+    [ReceiverTelephoneNo] nvarchar(255) NULL,
+    [ConsignmentRef] nvarchar(255) NULL,
+    [CustomerID] bigint NOT NULL DEFAULT 0,
+    [SupplierID] bigint NOT NULL DEFAULT 0,
+    [ReceiverAddressID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PurchaseCreditLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PurchaseCreditID] bigint NOT NULL DEFAULT 0,
+    [LineNumber] int NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [ProductUOMID] bigint NOT NULL DEFAULT 0,
+    [QtyCredited] decimal(18,6) NOT NULL DEFAULT 0,
+    [QtyDespatched] decimal(18,6) NOT NULL DEFAULT 0,
+    [UnitCost] decimal(18,6) NOT NULL DEFAULT 0,
+    [LineExtendedCost] decimal(18,6) NOT NULL DEFAULT 0,
+    [TaxID] bigint NOT NULL DEFAULT 0,
+    [Tax] decimal(18,6) NOT NULL DEFAULT 0,
+    [LineTotal] decimal(18,6) NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [PurchaseCreditBatchDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PurchaseCreditID] bigint NOT NULL DEFAULT 0,
+    [PurchaseCreditLineID] bigint NOT NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [GradeID] bigint NOT NULL DEFAULT 0,
+    [BinLocationID] bigint NOT NULL DEFAULT 0,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [QtyDespatched] decimal(18,6) NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PurchaseCreditExtraCharges] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PurchaseCreditID] bigint NOT NULL DEFAULT 0,
+    [ChargeID] bigint NOT NULL DEFAULT 0,
+    [ChargePriority] int NOT NULL DEFAULT 0,
+    [ChargeQuantity] int NOT NULL DEFAULT 0,
+    [ChargeTaxID] bigint NOT NULL DEFAULT 0,
+    [TaxRate] float NOT NULL DEFAULT 0,
+    [Tax] float NOT NULL DEFAULT 0,
+    [ChargeTotal] float NOT NULL DEFAULT 0,
+    [Comment] nvarchar(255) NULL,
+    [ManualOverride] int NOT NULL DEFAULT 0,
+    [ChargeRate] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargeUOMID] bigint NOT NULL DEFAULT 0,
+    [ProductGroupID] bigint NOT NULL DEFAULT 0,
+    [LocalChargeTotal] float NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PurchaseRequest] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [RequestNo] nvarchar(255) NULL,
+    [RequestTypeID] bigint NOT NULL DEFAULT 0,
+    [PrincipalID] bigint NOT NULL DEFAULT 0,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [Reference] nvarchar(255) NULL,
+    [ReceiverManFlag] int NOT NULL DEFAULT 0,
+    [ReceiverAddressID] bigint NOT NULL DEFAULT 0,
+    [ReceiverName] nvarchar(255) NULL,
+    [ReceiverContact] nvarchar(255) NULL,
+    [ReceiverTelephone] nvarchar(255) NULL,
+    [RequiredDate] datetime NULL,
+    [PrintedFlag] int NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [RequestDate] datetime NULL,
+    [RequestNotes] nvarchar(max) NULL,
+    [EmergencyFlag] int NOT NULL DEFAULT 0,
+    [EmergencyReasonID] bigint NOT NULL DEFAULT 0,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [ApprovedByID] bigint NOT NULL DEFAULT 0,
+    [ApprovedDate] datetime NULL,
+    [LastUpdatedByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [PurchaseRequestLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PurchaseRequestID] bigint NOT NULL DEFAULT 0,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [ProductUOMID] bigint NOT NULL DEFAULT 0,
+    [QtyRequested] float NOT NULL DEFAULT 0,
+    [SOHQtyRequested] float NOT NULL DEFAULT 0,
+    [QtyApproved] float NOT NULL DEFAULT 0,
+    [SOHQtyApproved] float NOT NULL DEFAULT 0,
+    [LineNumber] nvarchar(255) NULL,
+    [RequiredDate] datetime NULL,
+    [ApprovedDate] datetime NULL,
+    [ApprovedByID] bigint NOT NULL DEFAULT 0,
+    [LineStatusID] bigint NOT NULL DEFAULT 0,
+    [PurchaseOrderID] bigint NOT NULL DEFAULT 0,
+    [ProductDesc] nvarchar(255) NULL,
+    [UnitCost] float NOT NULL DEFAULT 0,
+    [LineExtendedCost] float NOT NULL DEFAULT 0,
+    [TaxID] bigint NOT NULL DEFAULT 0,
+    [Tax] float NOT NULL DEFAULT 0,
+    [LineTotal] float NOT NULL DEFAULT 0,
+    [Notes] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [RMS_Transactions] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [RecordID] bigint NOT NULL DEFAULT 0,
+    [TransactionType] int NOT NULL DEFAULT 0,
+    [TransferID] bigint NOT NULL DEFAULT 0,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [LocationID] bigint NOT NULL DEFAULT 0,
+    [TransactionDate] datetime NULL,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [EmployeeID] bigint NOT NULL DEFAULT 0,
+    [Details] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [RMS_PickPutaway] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TransferID] bigint NOT NULL DEFAULT 0,
+    [RecordID] bigint NOT NULL DEFAULT 0,
+    [OldWarehouseID] bigint NOT NULL DEFAULT 0,
+    [OldLocationID] bigint NOT NULL DEFAULT 0,
+    [NewWarehouseID] bigint NOT NULL DEFAULT 0,
+    [NewLocationID] bigint NOT NULL DEFAULT 0,
+    [Status] int NOT NULL DEFAULT 0,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [EntryDate] datetime NULL
+)
+GO
+
+CREATE TABLE [GM_STRIN_rec] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [GMSTRIN_BATCHNO] nvarchar(255) NULL,
+    [GMSTRIN_MESSAGETYPE] nvarchar(255) NULL,
+    [GMSTRIN_LINENUMBER] int NOT NULL DEFAULT 0,
+    [GMSTRIN_CUSTORDERNO] nvarchar(255) NULL,
+    [GMSTRIN_ORDERDATE] datetime NULL,
+    [GMSTRIN_CUSTORDERTYPE] nvarchar(255) NULL,
+    [GMSTRIN_PRODUCTCODE] nvarchar(255) NULL,
+    [GMSTRIN_REFERENCE] nvarchar(255) NULL,
+    [GMSTRIN_TRANSACTIONQTY] float NOT NULL DEFAULT 0,
+    [GMSTRIN_PORDERNUMBER] nvarchar(255) NULL,
+    [GMSTRIN_DELIVERYDOCKETNO] nvarchar(255) NULL,
+    [GMSTRIN_INVOICENUMBER] nvarchar(255) NULL,
+    [GMSTRIN_CANCELTYPE] int NOT NULL DEFAULT 0,
+    [GMSTRIN_CANCELSUCCESSFLAG] int NOT NULL DEFAULT 0,
+    [GMSTRIN_COMMENTS] nvarchar(255) NULL,
+    [GMSTRIN_DOWNLOADDATE] datetime NULL,
+    [GMSTRIN_DOWNLOADFLAG] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [GM_STROut_rec] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [GMSTROUT_BATCHNO] nvarchar(255) NULL,
+    [GMSTROUT_MESSAGETYPE] nvarchar(255) NULL,
+    [GMSTROUT_CUSTOMERORDERNO] nvarchar(255) NULL,
+    [GMSTROUT_CUSTOMERORDERTYPE] nvarchar(255) NULL,
+    [GMSTROUT_LINENUMBER] int NOT NULL DEFAULT 0,
+    [GMSTROUT_PRODUCTCODE] nvarchar(255) NULL,
+    [GMSTROUT_DOCUMENTDATE] datetime NULL,
+    [GMSTROUT_TRANSACTIONQTY] float NOT NULL DEFAULT 0,
+    [GMSTROUT_SHIPNAME_INSTRUCTIONS1] nvarchar(255) NULL,
+    [GMSTROUT_SHIPADD1_INSTRUCTIONS2] nvarchar(255) NULL,
+    [GMSTROUT_SHIPADD2_INSTRUCTIONS3] nvarchar(255) NULL,
+    [GMSTROUT_SHIPADD3_INSTRUCTIONS4] nvarchar(255) NULL,
+    [GMSTROUT_CANCELTYPE] int NOT NULL DEFAULT 0,
+    [GMSTROUT_COD_AMOUNTTOCOLLECT] float NOT NULL DEFAULT 0,
+    [GMSTROUT_DOCUMENTTYPE] int NOT NULL DEFAULT 0,
+    [GMSTROUT_COMMENT] nvarchar(255) NULL,
+    [GMSTROUT_NAMEOFPERSONPAYING] nvarchar(255) NULL,
+    [GMSTROUT_DOWNLOADDATE] datetime NULL,
+    [GMSTROUT_PROCESSED] int NOT NULL DEFAULT 0,
+    [GMSTROUT_PROCESSEDDATE] datetime NULL,
+    [GMSTROUT_ORDERID] bigint NOT NULL DEFAULT 0,
+    [GMSTROUT_CONSIGNMENTID] bigint NOT NULL DEFAULT 0
+)
+GO
+
 -- ---------------------------------------------------------------- Finance and manufacturing (004_DBStructure; types as the entity classes hold them)
 
 CREATE TABLE [Shift] (

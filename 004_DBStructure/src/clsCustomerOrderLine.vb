@@ -60,29 +60,10 @@ Public Class clsCustomerOrderLine
         Return Nothing
     End Function
 
-    ' Copies each column of the row into the same-named property or field of objTarget (a
-    ' leading underscore on the member also matches, for looked-up values such as _ProductCode);
-    ' NULLs and columns with no member are skipped.
-    Friend Shared Sub FillFromRow(ByVal objTarget As Object, ByVal row As DataRow)
-        Dim typType As Type = objTarget.GetType
-        For Each dc As DataColumn In row.Table.Columns
-            If IsDBNull(row(dc)) Then Continue For
-            For Each sName As String In {dc.ColumnName, "_" & dc.ColumnName}
-                Dim prp As PropertyInfo = typType.GetProperty(sName, BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.IgnoreCase)
-                Dim fld As FieldInfo = typType.GetField(sName, BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.IgnoreCase)
-                Dim typTarget As Type = If(prp IsNot Nothing AndAlso prp.CanWrite, prp.PropertyType, If(fld IsNot Nothing, fld.FieldType, Nothing))
-                If typTarget Is Nothing OrElse (typTarget IsNot GetType(String) AndAlso Not typTarget.IsValueType) Then Continue For
-                Dim objValue As Object
-                If typTarget.IsEnum Then
-                    objValue = [Enum].ToObject(typTarget, CLng(Val(row(dc).ToString)))
-                Else
-                    objValue = Convert.ChangeType(row(dc), typTarget)
-                End If
-                If prp IsNot Nothing AndAlso prp.CanWrite Then prp.SetValue(objTarget, objValue) Else fld.SetValue(objTarget, objValue)
-                Exit For
-            Next
-        Next
-    End Sub
+    ''' <summary>Whether the row holds the column and it is not empty (NULL); the entity fills read a column only then.</summary>
+    Friend Shared Function HasValue(ByVal row As DataRow, ByVal sColumn As String) As Boolean
+        Return row.Table.Columns.Contains(sColumn) AndAlso Not IsDBNull(row(sColumn))
+    End Function
 
     ''' <summary>
     ''' The line of row iRow of the first table; a blank line when there is no such row.
@@ -91,7 +72,7 @@ Public Class clsCustomerOrderLine
         Dim typLine As New cls_CustomerOrderLine
         Try
             If dtsLines Is Nothing OrElse dtsLines.Tables.Count = 0 OrElse dtsLines.Tables(0).Rows.Count <= iRow Then Return typLine
-            FillFromRow(typLine, dtsLines.Tables(0).Rows(iRow))
+            Fill_CustomerOrderLine(typLine, dtsLines.Tables(0).Rows(iRow))
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try
@@ -139,24 +120,20 @@ Public Class clsCustomerOrderLine
     End Function
 
     ''' <summary>
-    ''' Writes objSource's stored members (readable and writable, of a value type or String, not
-    ''' ID and not named with a leading underscore) as the same-named columns of sTable, as
-    ''' parameters, the entries of dicFixed taking their columns' values: an INSERT when lID is 0,
-    ''' else the UPDATE of row lID. In the open transaction when bWithinTxn. The row's ID (the new
-    ''' one for an insert), or -1 on a failure.
+    ''' Writes the columns dicColumns names (an entity's Columns_ list) with their values to sTable,
+    ''' as parameters (an unset date as NULL), the entries of dicFixed taking their columns'
+    ''' values: an INSERT when lID is 0, else the UPDATE of row lID. In the open transaction when
+    ''' bWithinTxn. The row's ID (the new one for an insert), or -1 on a failure.
     ''' </summary>
-    Friend Shared Function SaveMembers(ByVal objSource As Object, ByVal sTable As String, ByVal lID As Long, ByVal dicFixed As Dictionary(Of String, Object),
+    Friend Shared Function SaveColumns(ByVal dicColumns As Dictionary(Of String, Object), ByVal sTable As String, ByVal lID As Long, ByVal dicFixed As Dictionary(Of String, Object),
                                        ByVal typConnection As IConnectionVars, Optional ByVal bWithinTxn As Boolean = True) As Long
         Dim htParameters As New Hashtable
         Dim lstColumns As New List(Of String)
-        For Each prp As PropertyInfo In objSource.GetType.GetProperties()
-            If prp.Name = "ID" OrElse prp.Name.StartsWith("_") OrElse Not prp.CanRead OrElse Not prp.CanWrite OrElse prp.GetIndexParameters.Length > 0 Then Continue For
-            If prp.PropertyType IsNot GetType(String) AndAlso Not prp.PropertyType.IsValueType Then Continue For
-            Dim objValue As Object = prp.GetValue(objSource)
-            If prp.PropertyType.IsEnum Then objValue = CInt(objValue)
+        For Each kvp As KeyValuePair(Of String, Object) In dicColumns
+            Dim objValue As Object = kvp.Value
             If TypeOf objValue Is Date AndAlso CDate(objValue) = Date.MinValue Then objValue = DBNull.Value
-            htParameters("@" & prp.Name) = If(objValue, "")
-            lstColumns.Add(prp.Name)
+            htParameters("@" & kvp.Key) = If(objValue, "")
+            lstColumns.Add(kvp.Key)
         Next
         If dicFixed IsNot Nothing Then
             For Each kvp As KeyValuePair(Of String, Object) In dicFixed
@@ -185,7 +162,7 @@ Public Class clsCustomerOrderLine
         Try
             If typCustomerOrder.CustomerOrderLines Is Nothing Then Return True
             For Each typLine As cls_CustomerOrderLine In typCustomerOrder.CustomerOrderLines
-                Dim lID As Long = SaveMembers(typLine, "CustomerOrderLine", typLine.ID, New Dictionary(Of String, Object) From {{"CustomerOrderID", typCustomerOrder.ID}}, typConnection)
+                Dim lID As Long = SaveColumns(Columns_CustomerOrderLine(typLine), "CustomerOrderLine", typLine.ID, New Dictionary(Of String, Object) From {{"CustomerOrderID", typCustomerOrder.ID}}, typConnection)
                 If lID < 0 Then Return False
                 typLine.ID = lID
             Next
@@ -268,6 +245,50 @@ Public Class clsCustomerOrderLine
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try
         Return lstTransactions
+    End Function
+
+    ''' <summary>
+    ''' Fills the cls_CustomerOrderLine from the row, column by column: each column the row holds and that is not
+    ''' empty fills the member of its name, or the member of its name with a leading underscore
+    ''' (a looked-up column); the other members keep their values.
+    ''' </summary>
+    Private Shared Sub Fill_CustomerOrderLine(ByVal typLine As cls_CustomerOrderLine, ByVal row As DataRow)
+        With typLine
+            If clsCustomerOrderLine.HasValue(row, "ID") Then .ID = CLng(row("ID"))
+            If clsCustomerOrderLine.HasValue(row, "ChargingMethodID") Then .ChargingMethodID = CLng(row("ChargingMethodID"))
+            If clsCustomerOrderLine.HasValue(row, "ChargingUOMID") Then .ChargingUOMID = CLng(row("ChargingUOMID"))
+            If clsCustomerOrderLine.HasValue(row, "Comment") Then .Comment = row("Comment").ToString
+            If clsCustomerOrderLine.HasValue(row, "LineNumber") Then .LineNumber = row("LineNumber").ToString
+            If clsCustomerOrderLine.HasValue(row, "ProductID") Then .ProductID = CLng(row("ProductID"))
+            If clsCustomerOrderLine.HasValue(row, "ProductUOMID") Then .ProductUOMID = CLng(row("ProductUOMID"))
+            If clsCustomerOrderLine.HasValue(row, "QtyOrdered") Then .QtyOrdered = CDbl(row("QtyOrdered"))
+            If clsCustomerOrderLine.HasValue(row, "QtyShipped") Then .QtyShipped = CDbl(row("QtyShipped"))
+            If clsCustomerOrderLine.HasValue(row, "ShortStockFlag") Then .ShortStockFlag = CType(CInt(Val(row("ShortStockFlag").ToString)), YesNoType)
+            If clsCustomerOrderLine.HasValue(row, "SOHQtyAllocated") Then .SOHQtyAllocated = CDbl(row("SOHQtyAllocated"))
+            If clsCustomerOrderLine.HasValue(row, "SOHQuantity") Then .SOHQuantity = CDbl(row("SOHQuantity"))
+            If clsCustomerOrderLine.HasValue(row, "ProductCode") Then ._ProductCode = row("ProductCode").ToString
+            If clsCustomerOrderLine.HasValue(row, "ProductDesc") Then ._ProductDesc = row("ProductDesc").ToString
+            If clsCustomerOrderLine.HasValue(row, "ProductGroupID") Then ._ProductGroupID = CLng(row("ProductGroupID"))
+        End With
+    End Sub
+
+    ''' <summary>
+    ''' The columns the cls_CustomerOrderLine is saved to, column by column: each stored member (not ID, not the
+    ''' looked-up ones with a leading underscore) under its own name.
+    ''' </summary>
+    Private Shared Function Columns_CustomerOrderLine(ByVal typLine As cls_CustomerOrderLine) As Dictionary(Of String, Object)
+        Return New Dictionary(Of String, Object) From {
+            {"ChargingMethodID", typLine.ChargingMethodID},
+            {"ChargingUOMID", typLine.ChargingUOMID},
+            {"Comment", typLine.Comment},
+            {"LineNumber", typLine.LineNumber},
+            {"ProductID", typLine.ProductID},
+            {"ProductUOMID", typLine.ProductUOMID},
+            {"QtyOrdered", typLine.QtyOrdered},
+            {"QtyShipped", typLine.QtyShipped},
+            {"ShortStockFlag", CInt(typLine.ShortStockFlag)},
+            {"SOHQtyAllocated", typLine.SOHQtyAllocated},
+            {"SOHQuantity", typLine.SOHQuantity}}
     End Function
 
 End Class

@@ -20,7 +20,7 @@ Public Class clsPackage
                 Case TrueFalseErrorType._Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 Case TrueFalseErrorType._False
-                    clsCustomerOrderLine.FillFromRow(typPackage, dtsDataset.Tables(0).Rows(0))
+                    Fill_WMS_Package(typPackage, dtsDataset.Tables(0).Rows(0))
                     If bIncludeLines Then typPackage.PackageLines = clsPackageLine.GetPackageLines(typPackage.ID, typConnection)
             End Select
         Catch ex As Exception
@@ -44,7 +44,7 @@ Public Class clsPackage
     Public Shared Function UpdateWMS_Package(ByVal typPackage As cls_WMS_Package, ByVal bWithinTxn As Boolean, ByVal typConnection As IConnectionVars,
                                              Optional ByVal dteMovementDate As Date = Nothing, Optional ByVal objReserved1 As Object = Nothing, Optional ByVal objReserved2 As Object = Nothing) As Boolean
         Try
-            Dim lID As Long = clsCustomerOrderLine.SaveMembers(typPackage, "WMS_Package", typPackage.ID, Nothing, typConnection, bWithinTxn)
+            Dim lID As Long = clsCustomerOrderLine.SaveColumns(Columns_WMS_Package(typPackage), "WMS_Package", typPackage.ID, Nothing, typConnection, bWithinTxn)
             If lID < 0 Then Return False
             typPackage.ID = lID
             Return True
@@ -95,6 +95,55 @@ Public Class clsPackage
             bOK = False
         End Try
         Return bOK
+    End Function
+
+    ''' <summary>
+    ''' Fills the cls_WMS_Package from the row, column by column: each column the row holds and that is not
+    ''' empty fills the member of its name, or the member of its name with a leading underscore
+    ''' (a looked-up column); the other members keep their values.
+    ''' </summary>
+    Private Shared Sub Fill_WMS_Package(ByVal typPackage As cls_WMS_Package, ByVal row As DataRow)
+        With typPackage
+            If clsCustomerOrderLine.HasValue(row, "ID") Then .ID = CLng(row("ID"))
+            If clsCustomerOrderLine.HasValue(row, "BinLocationID") Then .BinLocationID = CLng(row("BinLocationID"))
+            If clsCustomerOrderLine.HasValue(row, "PackageNumberID") Then .PackageNumberID = CLng(row("PackageNumberID"))
+            If clsCustomerOrderLine.HasValue(row, "PalletNo") Then .PalletNo = row("PalletNo").ToString
+            If clsCustomerOrderLine.HasValue(row, "IncludeSlipSheet") Then .IncludeSlipSheet = CType(CInt(Val(row("IncludeSlipSheet").ToString)), YesNoType)
+            If clsCustomerOrderLine.HasValue(row, "Barcode") Then .Barcode = row("Barcode").ToString
+            If clsCustomerOrderLine.HasValue(row, "PackageTypeID") Then .PackageTypeID = CLng(row("PackageTypeID"))
+            If clsCustomerOrderLine.HasValue(row, "DateEntered") Then .DateEntered = CDate(row("DateEntered"))
+            If clsCustomerOrderLine.HasValue(row, "EnteredByID") Then .EnteredByID = CLng(row("EnteredByID"))
+            If clsCustomerOrderLine.HasValue(row, "InStocktake") Then .InStocktake = CType(CInt(Val(row("InStocktake").ToString)), YesNoType)
+            If clsCustomerOrderLine.HasValue(row, "IsDespatched") Then .IsDespatched = CType(CInt(Val(row("IsDespatched").ToString)), YesNoType)
+            If clsCustomerOrderLine.HasValue(row, "IsReserved") Then .IsReserved = CType(CInt(Val(row("IsReserved").ToString)), YesNoType)
+            If clsCustomerOrderLine.HasValue(row, "PalletTypeID") Then .PalletTypeID = CLng(row("PalletTypeID"))
+            If clsCustomerOrderLine.HasValue(row, "PrincipalID") Then .PrincipalID = CLng(row("PrincipalID"))
+            If clsCustomerOrderLine.HasValue(row, "ProductID") Then .ProductID = CLng(row("ProductID"))
+            If clsCustomerOrderLine.HasValue(row, "WarehouseID") Then .WarehouseID = CLng(row("WarehouseID"))
+        End With
+    End Sub
+
+    ''' <summary>
+    ''' The columns the cls_WMS_Package is saved to, column by column: each stored member (not ID, not the
+    ''' looked-up ones with a leading underscore) under its own name.
+    ''' </summary>
+    Private Shared Function Columns_WMS_Package(ByVal typPackage As cls_WMS_Package) As Dictionary(Of String, Object)
+        Return New Dictionary(Of String, Object) From {
+            {"BinLocationID", typPackage.BinLocationID},
+            {"PackageNumberID", typPackage.PackageNumberID},
+            {"PalletNo", typPackage.PalletNo},
+            {"IncludeSlipSheet", CInt(typPackage.IncludeSlipSheet)},
+            {"Barcode", typPackage.Barcode},
+            {"PackageTypeID", typPackage.PackageTypeID},
+            {"DateEntered", typPackage.DateEntered},
+            {"EnteredByID", typPackage.EnteredByID},
+            {"InStocktake", CInt(typPackage.InStocktake)},
+            {"IsDespatched", CInt(typPackage.IsDespatched)},
+            {"IsReserved", CInt(typPackage.IsReserved)},
+            {"PalletTypeID", typPackage.PalletTypeID},
+            {"PrincipalID", typPackage.PrincipalID},
+            {"ProductID", typPackage.ProductID},
+            {"WarehouseID", typPackage.WarehouseID}}
     End Function
 
 End Class

@@ -23,7 +23,7 @@ Public Class clsPackageLine
         Dim typLine As New cls_WMS_PackageLine
         Try
             If dtvLines IsNot Nothing AndAlso dtvLines.Count > iRow Then
-                clsCustomerOrderLine.FillFromRow(typLine, dtvLines(iRow).Row)
+                Fill_WMS_PackageLine(typLine, dtvLines(iRow).Row)
                 typLine.OrigQuantity = typLine.Quantity
             End If
         Catch ex As Exception
@@ -51,5 +51,28 @@ Public Class clsPackageLine
         End Try
         Return lstLines
     End Function
+
+    ''' <summary>
+    ''' Fills the cls_WMS_PackageLine from the row, column by column: each column the row holds and that is not
+    ''' empty fills the member of its name, or the member of its name with a leading underscore
+    ''' (a looked-up column); the other members keep their values.
+    ''' </summary>
+    Private Shared Sub Fill_WMS_PackageLine(ByVal typLine As cls_WMS_PackageLine, ByVal row As DataRow)
+        With typLine
+            If clsCustomerOrderLine.HasValue(row, "UseByDate") Then .UseByDate = CDate(row("UseByDate"))
+            If clsCustomerOrderLine.HasValue(row, "MfgDate") Then .MfgDate = CDate(row("MfgDate"))
+            If clsCustomerOrderLine.HasValue(row, "Quantity") Then .Quantity = CDbl(row("Quantity"))
+            If clsCustomerOrderLine.HasValue(row, "ProductID") Then .ProductID = CLng(row("ProductID"))
+            If clsCustomerOrderLine.HasValue(row, "SerialBatch") Then .SerialBatch = row("SerialBatch").ToString
+            If clsCustomerOrderLine.HasValue(row, "GradeID") Then .GradeID = CLng(row("GradeID"))
+            If clsCustomerOrderLine.HasValue(row, "PackageID") Then .PackageID = CLng(row("PackageID"))
+            If clsCustomerOrderLine.HasValue(row, "ProductCode") Then ._ProductCode = row("ProductCode").ToString
+            If clsCustomerOrderLine.HasValue(row, "ProductDesc") Then ._ProductDesc = row("ProductDesc").ToString
+            If clsCustomerOrderLine.HasValue(row, "UOMCode") Then ._UOMCode = row("UOMCode").ToString
+            If clsCustomerOrderLine.HasValue(row, "OrigQuantity") Then .OrigQuantity = CDbl(row("OrigQuantity"))
+            If clsCustomerOrderLine.HasValue(row, "ChildPackageID") Then .ChildPackageID = CLng(row("ChildPackageID"))
+            If clsCustomerOrderLine.HasValue(row, "BinLocationID") Then ._BinLocationID = CLng(row("BinLocationID"))
+        End With
+    End Sub
 
 End Class

@@ -18,7 +18,7 @@ Public Class clsProductWarehouse
         If bIncludeDescriptions Then
             sSQL &= ", [Product].[Code] AS [ProductCode], [Product].[LongDescription] AS [ProductDescription], [Product].[CustomerID] AS [ProductCustomerID] "
             sSQL &= ", [WMS_Warehouse].[Code] AS [WarehouseCode], [WMS_Warehouse].[Description] AS [WarehouseDescription] "
-            sSQL &= ", [Debtor].[Code] AS [PrincipalCode], [Debtor].[Name] AS [PrincipalDescription] "
+            sSQL &= ", [Debtor].[DebtorNo] AS [PrincipalCode], [Debtor].[DebtorName] AS [PrincipalDescription] "
         End If
         sSQL &= " FROM [WMS_ProdWH] "
         If bIncludeDescriptions Then
@@ -40,7 +40,7 @@ Public Class clsProductWarehouse
                 Case TrueFalseErrorType._Error
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 Case TrueFalseErrorType._False
-                    clsCustomerOrderLine.FillFromRow(typProdWH, dtsDataset.Tables(0).Rows(0))
+                    Fill_WMS_ProdWH(typProdWH, dtsDataset.Tables(0).Rows(0))
                     typProdWH._OrigBinLocationID = typProdWH.BinLocationID
             End Select
         Catch ex As Exception
@@ -104,7 +104,7 @@ Public Class clsProductWarehouse
             typProdWH.LastUpdated = Now
             If bInsert Then typProdWH.DateCreated = Now
         End If
-        Dim lID As Long = clsCustomerOrderLine.SaveMembers(typProdWH, "WMS_ProdWH", If(bInsert, 0, typProdWH.ID), Nothing, typConnection, bWithinTxn)
+        Dim lID As Long = clsCustomerOrderLine.SaveColumns(Columns_WMS_ProdWH(typProdWH), "WMS_ProdWH", If(bInsert, 0, typProdWH.ID), Nothing, typConnection, bWithinTxn)
         Dim bOK As Boolean = (lID > 0)
         If bOK Then typProdWH.ID = lID
         If Not bOK AndAlso Not bSilent Then typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
@@ -139,6 +139,105 @@ Public Class clsProductWarehouse
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try
         Return False
+    End Function
+
+    ''' <summary>
+    ''' Fills the cls_WMS_ProdWH from the row, column by column: each column the row holds and that is not
+    ''' empty fills the member of its name, or the member of its name with a leading underscore
+    ''' (a looked-up column); the other members keep their values.
+    ''' </summary>
+    Private Shared Sub Fill_WMS_ProdWH(ByVal typProdWH As cls_WMS_ProdWH, ByVal row As DataRow)
+        With typProdWH
+            If clsCustomerOrderLine.HasValue(row, "ID") Then .ID = CLng(row("ID"))
+            If clsCustomerOrderLine.HasValue(row, "PrincipalID") Then .PrincipalID = CLng(row("PrincipalID"))
+            If clsCustomerOrderLine.HasValue(row, "ProductID") Then .ProductID = CLng(row("ProductID"))
+            If clsCustomerOrderLine.HasValue(row, "WarehouseID") Then .WarehouseID = CLng(row("WarehouseID"))
+            If clsCustomerOrderLine.HasValue(row, "SOHQty") Then .SOHQty = CDbl(row("SOHQty"))
+            If clsCustomerOrderLine.HasValue(row, "CommittedQty") Then .CommittedQty = CDbl(row("CommittedQty"))
+            If clsCustomerOrderLine.HasValue(row, "MFGCommittedQty") Then .MFGCommittedQty = CDbl(row("MFGCommittedQty"))
+            If clsCustomerOrderLine.HasValue(row, "FcstCommittedQty") Then .FcstCommittedQty = CDbl(row("FcstCommittedQty"))
+            If clsCustomerOrderLine.HasValue(row, "OnOrderQty") Then .OnOrderQty = CDbl(row("OnOrderQty"))
+            If clsCustomerOrderLine.HasValue(row, "MFGOnOrderQty") Then .MFGOnOrderQty = CDbl(row("MFGOnOrderQty"))
+            If clsCustomerOrderLine.HasValue(row, "FcstOnOrderQty") Then .FcstOnOrderQty = CDbl(row("FcstOnOrderQty"))
+            If clsCustomerOrderLine.HasValue(row, "InTransitQty") Then .InTransitQty = CDbl(row("InTransitQty"))
+            If clsCustomerOrderLine.HasValue(row, "MinStockLevel") Then .MinStockLevel = CDbl(row("MinStockLevel"))
+            If clsCustomerOrderLine.HasValue(row, "MinStockLevelDays") Then .MinStockLevelDays = CDbl(row("MinStockLevelDays"))
+            If clsCustomerOrderLine.HasValue(row, "MaxStockLevel") Then .MaxStockLevel = CDbl(row("MaxStockLevel"))
+            If clsCustomerOrderLine.HasValue(row, "DateCreated") Then .DateCreated = CDate(row("DateCreated"))
+            If clsCustomerOrderLine.HasValue(row, "DateLastMovement") Then .DateLastMovement = CDate(row("DateLastMovement"))
+            If clsCustomerOrderLine.HasValue(row, "DateLastStocktake") Then .DateLastStocktake = CDate(row("DateLastStocktake"))
+            If clsCustomerOrderLine.HasValue(row, "MinOrderQty") Then .MinOrderQty = CDbl(row("MinOrderQty"))
+            If clsCustomerOrderLine.HasValue(row, "OrderMultiple") Then .OrderMultiple = CDbl(row("OrderMultiple"))
+            If clsCustomerOrderLine.HasValue(row, "LeadTime") Then .LeadTime = CLng(row("LeadTime"))
+            If clsCustomerOrderLine.HasValue(row, "LastUpdated") Then .LastUpdated = CDate(row("LastUpdated"))
+            If clsCustomerOrderLine.HasValue(row, "BinLocationID") Then .BinLocationID = CLng(row("BinLocationID"))
+            If clsCustomerOrderLine.HasValue(row, "StocktakeQty") Then .StocktakeQty = CDbl(row("StocktakeQty"))
+            If clsCustomerOrderLine.HasValue(row, "WIPQty") Then .WIPQty = CDbl(row("WIPQty"))
+            If clsCustomerOrderLine.HasValue(row, "BinMinCapacity") Then .BinMinCapacity = CDec(row("BinMinCapacity"))
+            If clsCustomerOrderLine.HasValue(row, "UseDefaultBinOnly") Then .UseDefaultBinOnly = CType(CInt(Val(row("UseDefaultBinOnly").ToString)), YesNoType)
+            If clsCustomerOrderLine.HasValue(row, "ReceiptBinLocationID") Then .ReceiptBinLocationID = CLng(row("ReceiptBinLocationID"))
+            If clsCustomerOrderLine.HasValue(row, "Active") Then .Active = CType(CInt(Val(row("Active").ToString)), YesNoType)
+            If clsCustomerOrderLine.HasValue(row, "GradedSOHQty") Then .GradedSOHQty = CDec(row("GradedSOHQty"))
+            If clsCustomerOrderLine.HasValue(row, "ReservedQty") Then .ReservedQty = CDec(row("ReservedQty"))
+            If clsCustomerOrderLine.HasValue(row, "GradedReservedQty") Then .GradedReservedQty = CDec(row("GradedReservedQty"))
+            If clsCustomerOrderLine.HasValue(row, "BinStorageType") Then .BinStorageType = CInt(row("BinStorageType"))
+            If clsCustomerOrderLine.HasValue(row, "FcstAvgDailyUseMFG") Then .FcstAvgDailyUseMFG = CDec(row("FcstAvgDailyUseMFG"))
+            If clsCustomerOrderLine.HasValue(row, "FcstAvgDailyUseSales") Then .FcstAvgDailyUseSales = CDec(row("FcstAvgDailyUseSales"))
+            If clsCustomerOrderLine.HasValue(row, "CycleCountCategoryID") Then .CycleCountCategoryID = CLng(row("CycleCountCategoryID"))
+            If clsCustomerOrderLine.HasValue(row, "OrigBinLocationID") Then ._OrigBinLocationID = CLng(row("OrigBinLocationID"))
+            If clsCustomerOrderLine.HasValue(row, "PrincipalCode") Then ._PrincipalCode = row("PrincipalCode").ToString
+            If clsCustomerOrderLine.HasValue(row, "PrincipalDescription") Then ._PrincipalDescription = row("PrincipalDescription").ToString
+            If clsCustomerOrderLine.HasValue(row, "ProductCode") Then ._ProductCode = row("ProductCode").ToString
+            If clsCustomerOrderLine.HasValue(row, "ProductDescription") Then ._ProductDescription = row("ProductDescription").ToString
+            If clsCustomerOrderLine.HasValue(row, "WarehouseCode") Then ._WarehouseCode = row("WarehouseCode").ToString
+            If clsCustomerOrderLine.HasValue(row, "WarehouseDescription") Then ._WarehouseDescription = row("WarehouseDescription").ToString
+            If clsCustomerOrderLine.HasValue(row, "ProductCustomerID") Then ._ProductCustomerID = CLng(row("ProductCustomerID"))
+            If clsCustomerOrderLine.HasValue(row, "GUID") Then .GUID = If(TypeOf row("GUID") Is Guid, DirectCast(row("GUID"), Guid), New Guid(row("GUID").ToString))
+            If clsCustomerOrderLine.HasValue(row, "VersionNo") Then .VersionNo = CLng(row("VersionNo"))
+        End With
+    End Sub
+
+    ''' <summary>
+    ''' The columns the cls_WMS_ProdWH is saved to, column by column: each stored member (not ID, not the
+    ''' looked-up ones with a leading underscore) under its own name.
+    ''' </summary>
+    Private Shared Function Columns_WMS_ProdWH(ByVal typProdWH As cls_WMS_ProdWH) As Dictionary(Of String, Object)
+        Return New Dictionary(Of String, Object) From {
+            {"PrincipalID", typProdWH.PrincipalID},
+            {"ProductID", typProdWH.ProductID},
+            {"WarehouseID", typProdWH.WarehouseID},
+            {"SOHQty", typProdWH.SOHQty},
+            {"CommittedQty", typProdWH.CommittedQty},
+            {"MFGCommittedQty", typProdWH.MFGCommittedQty},
+            {"FcstCommittedQty", typProdWH.FcstCommittedQty},
+            {"OnOrderQty", typProdWH.OnOrderQty},
+            {"MFGOnOrderQty", typProdWH.MFGOnOrderQty},
+            {"FcstOnOrderQty", typProdWH.FcstOnOrderQty},
+            {"InTransitQty", typProdWH.InTransitQty},
+            {"MinStockLevel", typProdWH.MinStockLevel},
+            {"MinStockLevelDays", typProdWH.MinStockLevelDays},
+            {"MaxStockLevel", typProdWH.MaxStockLevel},
+            {"DateCreated", typProdWH.DateCreated},
+            {"DateLastMovement", typProdWH.DateLastMovement},
+            {"DateLastStocktake", typProdWH.DateLastStocktake},
+            {"MinOrderQty", typProdWH.MinOrderQty},
+            {"OrderMultiple", typProdWH.OrderMultiple},
+            {"LeadTime", typProdWH.LeadTime},
+            {"LastUpdated", typProdWH.LastUpdated},
+            {"BinLocationID", typProdWH.BinLocationID},
+            {"StocktakeQty", typProdWH.StocktakeQty},
+            {"WIPQty", typProdWH.WIPQty},
+            {"BinMinCapacity", typProdWH.BinMinCapacity},
+            {"UseDefaultBinOnly", CInt(typProdWH.UseDefaultBinOnly)},
+            {"ReceiptBinLocationID", typProdWH.ReceiptBinLocationID},
+            {"Active", CInt(typProdWH.Active)},
+            {"GradedSOHQty", typProdWH.GradedSOHQty},
+            {"ReservedQty", typProdWH.ReservedQty},
+            {"GradedReservedQty", typProdWH.GradedReservedQty},
+            {"BinStorageType", typProdWH.BinStorageType},
+            {"FcstAvgDailyUseMFG", typProdWH.FcstAvgDailyUseMFG},
+            {"FcstAvgDailyUseSales", typProdWH.FcstAvgDailyUseSales},
+            {"CycleCountCategoryID", typProdWH.CycleCountCategoryID}}
     End Function
 
 End Class

@@ -17,7 +17,7 @@ Public Class clsProductWarehouseBatchBin
     Public Shared Function Populate_WMS_ProdWHBatchBin(ByVal row As DataRow, ByVal typConnection As IConnectionVars) As cls_WMS_ProdWHBatchBin
         Dim typBatchBin As New cls_WMS_ProdWHBatchBin
         Try
-            clsCustomerOrderLine.FillFromRow(typBatchBin, row)
+            Fill_WMS_ProdWHBatchBin(typBatchBin, row)
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try
@@ -359,6 +359,37 @@ Public Class clsProductWarehouseBatchBin
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Fills the cls_WMS_ProdWHBatchBin from the row, column by column: each column the row holds and that is not
+    ''' empty fills the member of its name, or the member of its name with a leading underscore
+    ''' (a looked-up column); the other members keep their values.
+    ''' </summary>
+    Private Shared Sub Fill_WMS_ProdWHBatchBin(ByVal typBatchBin As cls_WMS_ProdWHBatchBin, ByVal row As DataRow)
+        With typBatchBin
+            If clsCustomerOrderLine.HasValue(row, "ID") Then .ID = CLng(row("ID"))
+            If clsCustomerOrderLine.HasValue(row, "PrincipalID") Then .PrincipalID = CLng(row("PrincipalID"))
+            If clsCustomerOrderLine.HasValue(row, "ProductID") Then .ProductID = CLng(row("ProductID"))
+            If clsCustomerOrderLine.HasValue(row, "WarehouseID") Then .WarehouseID = CLng(row("WarehouseID"))
+            If clsCustomerOrderLine.HasValue(row, "BinLocationID") Then .BinLocationID = CLng(row("BinLocationID"))
+            If clsCustomerOrderLine.HasValue(row, "GradeID") Then .GradeID = CLng(row("GradeID"))
+            If clsCustomerOrderLine.HasValue(row, "Serial_Batch") Then .Serial_Batch = row("Serial_Batch").ToString
+            If clsCustomerOrderLine.HasValue(row, "SOHQty") Then .SOHQty = CDbl(row("SOHQty"))
+            If clsCustomerOrderLine.HasValue(row, "ReservedQty") Then .ReservedQty = CDbl(row("ReservedQty"))
+            If clsCustomerOrderLine.HasValue(row, "LastMovement") Then .LastMovement = CDate(row("LastMovement"))
+            If clsCustomerOrderLine.HasValue(row, "LastStocktake") Then .LastStocktake = CDate(row("LastStocktake"))
+            If clsCustomerOrderLine.HasValue(row, "UseByDate") Then .UseByDate = CDate(row("UseByDate"))
+            If clsCustomerOrderLine.HasValue(row, "MfgDate") Then .MfgDate = CDate(row("MfgDate"))
+            If clsCustomerOrderLine.HasValue(row, "Active") Then .Active = CInt(row("Active"))
+            If clsCustomerOrderLine.HasValue(row, "InStockTake") Then .InStockTake = CType(CInt(Val(row("InStockTake").ToString)), YesNoType)
+            If clsCustomerOrderLine.HasValue(row, "LastReceiptDate") Then .LastReceiptDate = CDate(row("LastReceiptDate"))
+            If clsCustomerOrderLine.HasValue(row, "StockNotesID") Then .StockNotesID = CLng(row("StockNotesID"))
+            If clsCustomerOrderLine.HasValue(row, "PackageID") Then ._PackageID = CLng(row("PackageID"))
+            If clsCustomerOrderLine.HasValue(row, "OrderUOMID") Then ._OrderUOMID = CLng(row("OrderUOMID"))
+            If clsCustomerOrderLine.HasValue(row, "OrderUOMQuantity") Then ._OrderUOMQuantity = CDec(row("OrderUOMQuantity"))
+            If clsCustomerOrderLine.HasValue(row, "StockNotesText") Then ._StockNotesText = row("StockNotesText").ToString
+        End With
     End Sub
 
 End Class

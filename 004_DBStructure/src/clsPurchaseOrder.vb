@@ -486,7 +486,7 @@ Partial Public Class clsPurchaseOrder
                 Case TrueFalseErrorType._Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 Case TrueFalseErrorType._False
-                    clsCustomerOrderLine.FillFromRow(typPurchaseOrder, dtsDataset.Tables(0).Rows(0))
+                    Fill_PurchaseOrder(typPurchaseOrder, dtsDataset.Tables(0).Rows(0))
             End Select
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
@@ -588,5 +588,89 @@ Partial Public Class clsPurchaseOrder
     End Function
 
 #End Region
+
+    ''' <summary>
+    ''' Fills the cls_PurchaseOrder from the row, column by column: each column the row holds and that is not
+    ''' empty fills the member of its name, or the member of its name with a leading underscore
+    ''' (a looked-up column); the other members keep their values.
+    ''' </summary>
+    Private Shared Sub Fill_PurchaseOrder(ByVal typPurchaseOrder As cls_PurchaseOrder, ByVal row As DataRow)
+        With typPurchaseOrder
+            If clsCustomerOrderLine.HasValue(row, "ID") Then .ID = CLng(row("ID"))
+            If clsCustomerOrderLine.HasValue(row, "OrderNo") Then .OrderNo = row("OrderNo").ToString
+            If clsCustomerOrderLine.HasValue(row, "IsReceipt") Then ._IsReceipt = CBool(row("IsReceipt"))
+            If clsCustomerOrderLine.HasValue(row, "SupplierSenderReceiverID") Then .SupplierSenderReceiverID = CLng(row("SupplierSenderReceiverID"))
+            If clsCustomerOrderLine.HasValue(row, "SupplierID") Then .SupplierID = CLng(row("SupplierID"))
+            If clsCustomerOrderLine.HasValue(row, "OrderTypeID") Then .OrderTypeID = CLng(row("OrderTypeID"))
+            If clsCustomerOrderLine.HasValue(row, "BackOrderNo") Then .BackOrderNo = row("BackOrderNo").ToString
+            If clsCustomerOrderLine.HasValue(row, "CurrencyID") Then .CurrencyID = CLng(row("CurrencyID"))
+            If clsCustomerOrderLine.HasValue(row, "SupplierName") Then .SupplierName = row("SupplierName").ToString
+            If clsCustomerOrderLine.HasValue(row, "ReceiverName") Then .ReceiverName = row("ReceiverName").ToString
+            If clsCustomerOrderLine.HasValue(row, "PrintedFlag") Then .PrintedFlag = CType(CInt(Val(row("PrintedFlag").ToString)), YesNoType)
+            If clsCustomerOrderLine.HasValue(row, "EnteredByID") Then .EnteredByID = CLng(row("EnteredByID"))
+            If clsCustomerOrderLine.HasValue(row, "OrderDate") Then .OrderDate = CDate(row("OrderDate"))
+            If clsCustomerOrderLine.HasValue(row, "SupplierContact") Then .SupplierContact = row("SupplierContact").ToString
+            If clsCustomerOrderLine.HasValue(row, "SupplierTelephone") Then .SupplierTelephone = row("SupplierTelephone").ToString
+            If clsCustomerOrderLine.HasValue(row, "SupplierFax") Then .SupplierFax = row("SupplierFax").ToString
+            If clsCustomerOrderLine.HasValue(row, "ReceiverContact") Then .ReceiverContact = row("ReceiverContact").ToString
+            If clsCustomerOrderLine.HasValue(row, "DateWanted") Then .DateWanted = CDate(row("DateWanted"))
+            If clsCustomerOrderLine.HasValue(row, "Reference") Then .Reference = row("Reference").ToString
+            If clsCustomerOrderLine.HasValue(row, "DeliveryDocketNo") Then .DeliveryDocketNo = row("DeliveryDocketNo").ToString
+            If clsCustomerOrderLine.HasValue(row, "AuthorisedByID") Then .AuthorisedByID = CLng(row("AuthorisedByID"))
+            If clsCustomerOrderLine.HasValue(row, "Instructions") Then .Instructions = row("Instructions").ToString
+            If clsCustomerOrderLine.HasValue(row, "AutoPrintInstruction1") Then ._AutoPrintInstruction1 = row("AutoPrintInstruction1").ToString
+            If clsCustomerOrderLine.HasValue(row, "AutoPrintInstruction2") Then ._AutoPrintInstruction2 = row("AutoPrintInstruction2").ToString
+            If clsCustomerOrderLine.HasValue(row, "SubTotal") Then .SubTotal = CDec(row("SubTotal"))
+            If clsCustomerOrderLine.HasValue(row, "TotalExtraCharges") Then .TotalExtraCharges = CDbl(row("TotalExtraCharges"))
+            If clsCustomerOrderLine.HasValue(row, "Tax") Then .Tax = CDbl(row("Tax"))
+            If clsCustomerOrderLine.HasValue(row, "TotalAmount") Then .TotalAmount = CDbl(row("TotalAmount"))
+            If clsCustomerOrderLine.HasValue(row, "OrderNotes") Then .OrderNotes = row("OrderNotes").ToString
+            If clsCustomerOrderLine.HasValue(row, "SalesOrderID") Then .SalesOrderID = CLng(row("SalesOrderID"))
+            If clsCustomerOrderLine.HasValue(row, "AllowBackorderFlag") Then .AllowBackorderFlag = CType(CInt(Val(row("AllowBackorderFlag").ToString)), YesNoType)
+            If clsCustomerOrderLine.HasValue(row, "PrincipalID") Then .PrincipalID = CLng(row("PrincipalID"))
+            If clsCustomerOrderLine.HasValue(row, "WarehouseID") Then .WarehouseID = CLng(row("WarehouseID"))
+            If clsCustomerOrderLine.HasValue(row, "StatusID") Then .StatusID = CLng(row("StatusID"))
+            If clsCustomerOrderLine.HasValue(row, "ReceiptDate") Then .ReceiptDate = CDate(row("ReceiptDate"))
+            If clsCustomerOrderLine.HasValue(row, "ReceiptedByID") Then .ReceiptedByID = CLng(row("ReceiptedByID"))
+            If clsCustomerOrderLine.HasValue(row, "LastUpdatedByID") Then .LastUpdatedByID = CLng(row("LastUpdatedByID"))
+            If clsCustomerOrderLine.HasValue(row, "LastUpdated") Then .LastUpdated = CDate(row("LastUpdated"))
+            If clsCustomerOrderLine.HasValue(row, "ActualReceiptDate") Then .ActualReceiptDate = CDate(row("ActualReceiptDate"))
+            If clsCustomerOrderLine.HasValue(row, "ReceiptNotes") Then .ReceiptNotes = row("ReceiptNotes").ToString
+            If clsCustomerOrderLine.HasValue(row, "CreateBackOrder") Then ._CreateBackOrder = CBool(row("CreateBackOrder"))
+            If clsCustomerOrderLine.HasValue(row, "IncotermID") Then .IncotermID = CLng(row("IncotermID"))
+            If clsCustomerOrderLine.HasValue(row, "BuyExchangeRateOrig") Then .BuyExchangeRateOrig = CDbl(row("BuyExchangeRateOrig"))
+            If clsCustomerOrderLine.HasValue(row, "BuyExchangeRate") Then .BuyExchangeRate = CDbl(row("BuyExchangeRate"))
+            If clsCustomerOrderLine.HasValue(row, "OrigCurrencyID") Then .OrigCurrencyID = CLng(row("OrigCurrencyID"))
+            If clsCustomerOrderLine.HasValue(row, "SupplierManFlag") Then .SupplierManFlag = CType(CInt(Val(row("SupplierManFlag").ToString)), YesNoType)
+            If clsCustomerOrderLine.HasValue(row, "SupplierAddressID") Then .SupplierAddressID = CLng(row("SupplierAddressID"))
+            If clsCustomerOrderLine.HasValue(row, "ReceiverManFlag") Then .ReceiverManFlag = CType(CInt(Val(row("ReceiverManFlag").ToString)), YesNoType)
+            If clsCustomerOrderLine.HasValue(row, "ReceiverAddressID") Then .ReceiverAddressID = CLng(row("ReceiverAddressID"))
+            If clsCustomerOrderLine.HasValue(row, "ReceiverTelephone") Then .ReceiverTelephone = row("ReceiverTelephone").ToString
+            If clsCustomerOrderLine.HasValue(row, "AllowEarlyFlag") Then .AllowEarlyFlag = CType(CInt(Val(row("AllowEarlyFlag").ToString)), YesNoType)
+            If clsCustomerOrderLine.HasValue(row, "ShipVia") Then .ShipVia = row("ShipVia").ToString
+            If clsCustomerOrderLine.HasValue(row, "CustomerOrderID") Then .CustomerOrderID = CLng(row("CustomerOrderID"))
+            If clsCustomerOrderLine.HasValue(row, "FinancialStatusID") Then .FinancialStatusID = CLng(row("FinancialStatusID"))
+            If clsCustomerOrderLine.HasValue(row, "ETADate") Then .ETADate = CDate(row("ETADate"))
+            If clsCustomerOrderLine.HasValue(row, "LocalSubTotal") Then .LocalSubTotal = CDbl(row("LocalSubTotal"))
+            If clsCustomerOrderLine.HasValue(row, "LocalTotalExtraCharges") Then .LocalTotalExtraCharges = CDbl(row("LocalTotalExtraCharges"))
+            If clsCustomerOrderLine.HasValue(row, "LocalTax") Then .LocalTax = CDbl(row("LocalTax"))
+            If clsCustomerOrderLine.HasValue(row, "LocalTotalAmount") Then .LocalTotalAmount = CDbl(row("LocalTotalAmount"))
+            If clsCustomerOrderLine.HasValue(row, "ChargeZoneID") Then .ChargeZoneID = CLng(row("ChargeZoneID"))
+            If clsCustomerOrderLine.HasValue(row, "OverseasOrder") Then .OverseasOrder = CType(CInt(Val(row("OverseasOrder").ToString)), YesNoType)
+            If clsCustomerOrderLine.HasValue(row, "InvoiceID") Then .InvoiceID = CLng(row("InvoiceID"))
+            If clsCustomerOrderLine.HasValue(row, "MaxNumberUsed") Then .MaxNumberUsed = CInt(row("MaxNumberUsed"))
+            If clsCustomerOrderLine.HasValue(row, "ExtMovementFlag") Then .ExtMovementFlag = CType(CInt(Val(row("ExtMovementFlag").ToString)), YesNoType)
+            If clsCustomerOrderLine.HasValue(row, "ExportedDate") Then .ExportedDate = CDate(row("ExportedDate"))
+            If clsCustomerOrderLine.HasValue(row, "CostsNotUpdated") Then .CostsNotUpdated = CType(CInt(Val(row("CostsNotUpdated").ToString)), YesNoType)
+            If clsCustomerOrderLine.HasValue(row, "CostPort") Then .CostPort = row("CostPort").ToString
+            If clsCustomerOrderLine.HasValue(row, "PaymentTermsID") Then .PaymentTermsID = CLng(row("PaymentTermsID"))
+            If clsCustomerOrderLine.HasValue(row, "IsReCalcExchangeRate") Then .IsReCalcExchangeRate = CType(CInt(Val(row("IsReCalcExchangeRate").ToString)), YesNoType)
+            If clsCustomerOrderLine.HasValue(row, "ExpectedCartons") Then .ExpectedCartons = CDec(row("ExpectedCartons"))
+            If clsCustomerOrderLine.HasValue(row, "AllowReceiptByCarton") Then .AllowReceiptByCarton = CType(CInt(Val(row("AllowReceiptByCarton").ToString)), YesNoType)
+            If clsCustomerOrderLine.HasValue(row, "TotalCartons") Then .TotalCartons = CInt(row("TotalCartons"))
+            If clsCustomerOrderLine.HasValue(row, "StockReportedFlag") Then .StockReportedFlag = CType(CInt(Val(row("StockReportedFlag").ToString)), YesNoType)
+            If clsCustomerOrderLine.HasValue(row, "DateCreated") Then .DateCreated = CDate(row("DateCreated"))
+        End With
+    End Sub
 
 End Class

@@ -54,7 +54,7 @@ Public Class clsPurchaseOrderLine
         Dim typLine As New cls_PurchaseOrderLine
         Try
             If dtvLines IsNot Nothing AndAlso dtvLines.Count > iRow Then
-                clsCustomerOrderLine.FillFromRow(typLine, dtvLines(iRow).Row)
+                Fill_PurchaseOrderLine(typLine, dtvLines(iRow).Row)
                 typLine._OrigQtyReceived = CDec(typLine.QtyReceived)
             End If
         Catch ex As Exception
@@ -129,7 +129,7 @@ Public Class clsPurchaseOrderLine
                     End If
                     Continue For
                 End If
-                Dim lID As Long = clsCustomerOrderLine.SaveMembers(typLine, "PurchaseOrderLine", typLine.ID, New Dictionary(Of String, Object) From {{"PurchaseOrderID", typPurchaseOrder.ID}}, typConnection)
+                Dim lID As Long = clsCustomerOrderLine.SaveColumns(Columns_PurchaseOrderLine(typLine), "PurchaseOrderLine", typLine.ID, New Dictionary(Of String, Object) From {{"PurchaseOrderID", typPurchaseOrder.ID}}, typConnection)
                 If lID < 0 Then Return False
                 typLine.ID = lID
                 If Not clsPurchaseOrderBatchDetail.SavePurchaseOrderBatchDetails(typLine, typConnection) Then Return False
@@ -380,6 +380,154 @@ Public Class clsPurchaseOrderLine
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try
         Return False
+    End Function
+
+    ''' <summary>
+    ''' Fills the cls_PurchaseOrderLine from the row, column by column: each column the row holds and that is not
+    ''' empty fills the member of its name, or the member of its name with a leading underscore
+    ''' (a looked-up column); the other members keep their values.
+    ''' </summary>
+    Private Shared Sub Fill_PurchaseOrderLine(ByVal typLine As cls_PurchaseOrderLine, ByVal row As DataRow)
+        With typLine
+            If clsCustomerOrderLine.HasValue(row, "ID") Then .ID = CLng(row("ID"))
+            If clsCustomerOrderLine.HasValue(row, "PurchaseOrderID") Then .PurchaseOrderID = CLng(row("PurchaseOrderID"))
+            If clsCustomerOrderLine.HasValue(row, "ProductID") Then .ProductID = CLng(row("ProductID"))
+            If clsCustomerOrderLine.HasValue(row, "QtyOrdered") Then .QtyOrdered = CDbl(row("QtyOrdered"))
+            If clsCustomerOrderLine.HasValue(row, "ProductUOMID") Then .ProductUOMID = CLng(row("ProductUOMID"))
+            If clsCustomerOrderLine.HasValue(row, "SOHQtyOrdered") Then .SOHQtyOrdered = CDbl(row("SOHQtyOrdered"))
+            If clsCustomerOrderLine.HasValue(row, "QtyConfirmed") Then .QtyConfirmed = CDbl(row("QtyConfirmed"))
+            If clsCustomerOrderLine.HasValue(row, "SOHQtyConfirmed") Then .SOHQtyConfirmed = CDbl(row("SOHQtyConfirmed"))
+            If clsCustomerOrderLine.HasValue(row, "QtyReceived") Then .QtyReceived = CDbl(row("QtyReceived"))
+            If clsCustomerOrderLine.HasValue(row, "SOHQtyReceived") Then .SOHQtyReceived = CDbl(row("SOHQtyReceived"))
+            If clsCustomerOrderLine.HasValue(row, "Notes") Then .Notes = row("Notes").ToString
+            If clsCustomerOrderLine.HasValue(row, "OriginalDate") Then .OriginalDate = CDate(row("OriginalDate"))
+            If clsCustomerOrderLine.HasValue(row, "ShippingDate") Then .ShippingDate = CDate(row("ShippingDate"))
+            If clsCustomerOrderLine.HasValue(row, "LineStatusID") Then .LineStatusID = CLng(row("LineStatusID"))
+            If clsCustomerOrderLine.HasValue(row, "ETADate") Then .ETADate = CDate(row("ETADate"))
+            If clsCustomerOrderLine.HasValue(row, "PurchaseCategoryID") Then .PurchaseCategoryID = CLng(row("PurchaseCategoryID"))
+            If clsCustomerOrderLine.HasValue(row, "CustomerOrderID") Then .CustomerOrderID = CLng(row("CustomerOrderID"))
+            If clsCustomerOrderLine.HasValue(row, "ManufactJobID") Then .ManufactJobID = CLng(row("ManufactJobID"))
+            If clsCustomerOrderLine.HasValue(row, "UnitCost") Then .UnitCost = CDbl(row("UnitCost"))
+            If clsCustomerOrderLine.HasValue(row, "OrigUnitCost") Then .OrigUnitCost = CDbl(row("OrigUnitCost"))
+            If clsCustomerOrderLine.HasValue(row, "OrigPurchaseOrderLineID") Then .OrigPurchaseOrderLineID = CLng(row("OrigPurchaseOrderLineID"))
+            If clsCustomerOrderLine.HasValue(row, "LineExtendedCost") Then .LineExtendedCost = CDbl(row("LineExtendedCost"))
+            If clsCustomerOrderLine.HasValue(row, "Tax") Then .Tax = CDbl(row("Tax"))
+            If clsCustomerOrderLine.HasValue(row, "LineTotal") Then .LineTotal = CDbl(row("LineTotal"))
+            If clsCustomerOrderLine.HasValue(row, "TaxID") Then .TaxID = CLng(row("TaxID"))
+            If clsCustomerOrderLine.HasValue(row, "JobExtMovementID") Then .JobExtMovementID = CLng(row("JobExtMovementID"))
+            If clsCustomerOrderLine.HasValue(row, "LocalUnitCost") Then .LocalUnitCost = CDbl(row("LocalUnitCost"))
+            If clsCustomerOrderLine.HasValue(row, "LocalExtendedCost") Then .LocalExtendedCost = CDbl(row("LocalExtendedCost"))
+            If clsCustomerOrderLine.HasValue(row, "QtyBackOrder") Then .QtyBackOrder = CDbl(row("QtyBackOrder"))
+            If clsCustomerOrderLine.HasValue(row, "ExciseID") Then .ExciseID = CLng(row("ExciseID"))
+            If clsCustomerOrderLine.HasValue(row, "ExciseUnit") Then .ExciseUnit = CDbl(row("ExciseUnit"))
+            If clsCustomerOrderLine.HasValue(row, "ExciseRate") Then .ExciseRate = CDbl(row("ExciseRate"))
+            If clsCustomerOrderLine.HasValue(row, "ManualPrice") Then .ManualPrice = CType(CInt(Val(row("ManualPrice").ToString)), YesNoType)
+            If clsCustomerOrderLine.HasValue(row, "BatchCardID") Then .BatchCardID = CLng(row("BatchCardID"))
+            If clsCustomerOrderLine.HasValue(row, "PromotionPriceID") Then .PromotionPriceID = CLng(row("PromotionPriceID"))
+            If clsCustomerOrderLine.HasValue(row, "PurchaseRequestLineID") Then .PurchaseRequestLineID = CLng(row("PurchaseRequestLineID"))
+            If clsCustomerOrderLine.HasValue(row, "PromoDiscValue") Then .PromoDiscValue = CDbl(row("PromoDiscValue"))
+            If clsCustomerOrderLine.HasValue(row, "CurrentStockOnHand") Then .CurrentStockOnHand = CDbl(row("CurrentStockOnHand"))
+            If clsCustomerOrderLine.HasValue(row, "ServiceJobID") Then .ServiceJobID = CLng(row("ServiceJobID"))
+            If clsCustomerOrderLine.HasValue(row, "LocalLandedUnitCost") Then .LocalLandedUnitCost = CDec(row("LocalLandedUnitCost"))
+            If clsCustomerOrderLine.HasValue(row, "SalesOrderID") Then .SalesOrderID = CLng(row("SalesOrderID"))
+            If clsCustomerOrderLine.HasValue(row, "PackageTypeID") Then .PackageTypeID = CLng(row("PackageTypeID"))
+            If clsCustomerOrderLine.HasValue(row, "ImportDutyPct") Then .ImportDutyPct = CDbl(row("ImportDutyPct"))
+            If clsCustomerOrderLine.HasValue(row, "PurchaseFreightPct") Then .PurchaseFreightPct = CDbl(row("PurchaseFreightPct"))
+            If clsCustomerOrderLine.HasValue(row, "ImportDutyAmtLocal") Then .ImportDutyAmtLocal = CDbl(row("ImportDutyAmtLocal"))
+            If clsCustomerOrderLine.HasValue(row, "PurchaseFreightAmtLocal") Then .PurchaseFreightAmtLocal = CDbl(row("PurchaseFreightAmtLocal"))
+            If clsCustomerOrderLine.HasValue(row, "LineNumber") Then .LineNumber = row("LineNumber").ToString
+            If clsCustomerOrderLine.HasValue(row, "SpecialPriceFlag") Then .SpecialPriceFlag = CType(CInt(Val(row("SpecialPriceFlag").ToString)), YesNoType)
+            If clsCustomerOrderLine.HasValue(row, "DiscountAmount") Then .DiscountAmount = CDbl(row("DiscountAmount"))
+            If clsCustomerOrderLine.HasValue(row, "DiscountPerc") Then .DiscountPerc = CDbl(row("DiscountPerc"))
+            If clsCustomerOrderLine.HasValue(row, "DiscountedUnitCost") Then .DiscountedUnitCost = CDbl(row("DiscountedUnitCost"))
+            If clsCustomerOrderLine.HasValue(row, "ProductDesc") Then .ProductDesc = row("ProductDesc").ToString
+            If clsCustomerOrderLine.HasValue(row, "WarehouseStockOnHand") Then .WarehouseStockOnHand = CDec(row("WarehouseStockOnHand"))
+            If clsCustomerOrderLine.HasValue(row, "ProductCode") Then ._ProductCode = row("ProductCode").ToString
+            If clsCustomerOrderLine.HasValue(row, "ProductDescription") Then ._ProductDescription = row("ProductDescription").ToString
+            If clsCustomerOrderLine.HasValue(row, "TraceabilityID") Then ._TraceabilityID = CLng(row("TraceabilityID"))
+            If clsCustomerOrderLine.HasValue(row, "ProductGroupID") Then ._ProductGroupID = CLng(row("ProductGroupID"))
+            If clsCustomerOrderLine.HasValue(row, "TaxPercentage") Then ._TaxPercentage = CDbl(row("TaxPercentage"))
+            If clsCustomerOrderLine.HasValue(row, "NonInventory") Then ._NonInventory = CInt(row("NonInventory"))
+            If clsCustomerOrderLine.HasValue(row, "UOMID") Then ._UOMID = CLng(row("UOMID"))
+            If clsCustomerOrderLine.HasValue(row, "UOMConvQty") Then ._UOMConvQty = CDec(row("UOMConvQty"))
+            If clsCustomerOrderLine.HasValue(row, "BuyExchangeRate") Then ._BuyExchangeRate = CDec(row("BuyExchangeRate"))
+            If clsCustomerOrderLine.HasValue(row, "MinQtyOrdered") Then ._MinQtyOrdered = CDbl(row("MinQtyOrdered"))
+            If clsCustomerOrderLine.HasValue(row, "OrderMultiple") Then ._OrderMultiple = CDbl(row("OrderMultiple"))
+            If clsCustomerOrderLine.HasValue(row, "LeadtTime") Then ._LeadtTime = CDbl(row("LeadtTime"))
+            If clsCustomerOrderLine.HasValue(row, "RequiredQty") Then ._RequiredQty = CDec(row("RequiredQty"))
+            If clsCustomerOrderLine.HasValue(row, "IsDeleted") Then ._IsDeleted = CBool(row("IsDeleted"))
+            If clsCustomerOrderLine.HasValue(row, "BinLocationID") Then ._BinLocationID = CLng(row("BinLocationID"))
+            If clsCustomerOrderLine.HasValue(row, "COARequired") Then ._COARequired = CType(CInt(Val(row("COARequired").ToString)), YesNoType)
+            If clsCustomerOrderLine.HasValue(row, "MandQARelease") Then ._MandQARelease = CType(CInt(Val(row("MandQARelease").ToString)), YesNoType)
+            If clsCustomerOrderLine.HasValue(row, "IsLabTestPurchaseOrder") Then ._IsLabTestPurchaseOrder = CBool(row("IsLabTestPurchaseOrder"))
+            If clsCustomerOrderLine.HasValue(row, "bIsCompleted") Then ._bIsCompleted = CBool(row("bIsCompleted"))
+            If clsCustomerOrderLine.HasValue(row, "TaxPct") Then ._TaxPct = CDec(row("TaxPct"))
+            If clsCustomerOrderLine.HasValue(row, "OrderTypeID") Then ._OrderTypeID = CLng(row("OrderTypeID"))
+            If clsCustomerOrderLine.HasValue(row, "OrigQtyReceived") Then ._OrigQtyReceived = CDec(row("OrigQtyReceived"))
+            If clsCustomerOrderLine.HasValue(row, "ProductUOMCode") Then ._ProductUOMCode = row("ProductUOMCode").ToString
+            If clsCustomerOrderLine.HasValue(row, "GUID") Then .GUID = If(TypeOf row("GUID") Is Guid, DirectCast(row("GUID"), Guid), New Guid(row("GUID").ToString))
+            If clsCustomerOrderLine.HasValue(row, "VersionNo") Then .VersionNo = CLng(row("VersionNo"))
+        End With
+    End Sub
+
+    ''' <summary>
+    ''' The columns the cls_PurchaseOrderLine is saved to, column by column: each stored member (not ID, not the
+    ''' looked-up ones with a leading underscore) under its own name.
+    ''' </summary>
+    Private Shared Function Columns_PurchaseOrderLine(ByVal typLine As cls_PurchaseOrderLine) As Dictionary(Of String, Object)
+        Return New Dictionary(Of String, Object) From {
+            {"PurchaseOrderID", typLine.PurchaseOrderID},
+            {"ProductID", typLine.ProductID},
+            {"QtyOrdered", typLine.QtyOrdered},
+            {"ProductUOMID", typLine.ProductUOMID},
+            {"SOHQtyOrdered", typLine.SOHQtyOrdered},
+            {"QtyConfirmed", typLine.QtyConfirmed},
+            {"SOHQtyConfirmed", typLine.SOHQtyConfirmed},
+            {"QtyReceived", typLine.QtyReceived},
+            {"SOHQtyReceived", typLine.SOHQtyReceived},
+            {"Notes", typLine.Notes},
+            {"OriginalDate", typLine.OriginalDate},
+            {"ShippingDate", typLine.ShippingDate},
+            {"LineStatusID", typLine.LineStatusID},
+            {"ETADate", typLine.ETADate},
+            {"PurchaseCategoryID", typLine.PurchaseCategoryID},
+            {"CustomerOrderID", typLine.CustomerOrderID},
+            {"ManufactJobID", typLine.ManufactJobID},
+            {"UnitCost", typLine.UnitCost},
+            {"OrigUnitCost", typLine.OrigUnitCost},
+            {"OrigPurchaseOrderLineID", typLine.OrigPurchaseOrderLineID},
+            {"LineExtendedCost", typLine.LineExtendedCost},
+            {"Tax", typLine.Tax},
+            {"LineTotal", typLine.LineTotal},
+            {"TaxID", typLine.TaxID},
+            {"JobExtMovementID", typLine.JobExtMovementID},
+            {"LocalUnitCost", typLine.LocalUnitCost},
+            {"LocalExtendedCost", typLine.LocalExtendedCost},
+            {"QtyBackOrder", typLine.QtyBackOrder},
+            {"ExciseID", typLine.ExciseID},
+            {"ExciseUnit", typLine.ExciseUnit},
+            {"ExciseRate", typLine.ExciseRate},
+            {"ManualPrice", CInt(typLine.ManualPrice)},
+            {"BatchCardID", typLine.BatchCardID},
+            {"PromotionPriceID", typLine.PromotionPriceID},
+            {"PurchaseRequestLineID", typLine.PurchaseRequestLineID},
+            {"PromoDiscValue", typLine.PromoDiscValue},
+            {"CurrentStockOnHand", typLine.CurrentStockOnHand},
+            {"ServiceJobID", typLine.ServiceJobID},
+            {"LocalLandedUnitCost", typLine.LocalLandedUnitCost},
+            {"SalesOrderID", typLine.SalesOrderID},
+            {"PackageTypeID", typLine.PackageTypeID},
+            {"ImportDutyPct", typLine.ImportDutyPct},
+            {"PurchaseFreightPct", typLine.PurchaseFreightPct},
+            {"ImportDutyAmtLocal", typLine.ImportDutyAmtLocal},
+            {"PurchaseFreightAmtLocal", typLine.PurchaseFreightAmtLocal},
+            {"LineNumber", typLine.LineNumber},
+            {"SpecialPriceFlag", CInt(typLine.SpecialPriceFlag)},
+            {"DiscountAmount", typLine.DiscountAmount},
+            {"DiscountPerc", typLine.DiscountPerc},
+            {"DiscountedUnitCost", typLine.DiscountedUnitCost},
+            {"ProductDesc", typLine.ProductDesc},
+            {"WarehouseStockOnHand", typLine.WarehouseStockOnHand}}
     End Function
 
 End Class

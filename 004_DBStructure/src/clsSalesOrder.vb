@@ -527,7 +527,7 @@ Partial Public Class clsSalesOrder
                     typConnection.chlHandler.Err_Handler(MethodInfo.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 Case TrueFalseErrorType._False
                     If dtsDataset.Tables(0).Rows.Count > lRow Then
-                        clsCustomerOrderLine.FillFromRow(typSalesOrder, dtsDataset.Tables(0).Rows(CInt(lRow)))
+                        Fill_SalesOrder(typSalesOrder, dtsDataset.Tables(0).Rows(CInt(lRow)))
                         typSalesOrder._OrigOperationalStatusID = typSalesOrder.OperationalStatusID
                     End If
             End Select
@@ -816,6 +816,152 @@ Partial Public Class clsSalesOrder
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Fills the cls_SalesOrder from the row, column by column: each column the row holds and that is not
+    ''' empty fills the member of its name, or the member of its name with a leading underscore
+    ''' (a looked-up column); the other members keep their values.
+    ''' </summary>
+    Private Shared Sub Fill_SalesOrder(ByVal typSalesOrder As cls_SalesOrder, ByVal row As DataRow)
+        With typSalesOrder
+            If clsCustomerOrderLine.HasValue(row, "ID") Then .ID = CLng(row("ID"))
+            If clsCustomerOrderLine.HasValue(row, "OrderNo") Then .OrderNo = row("OrderNo").ToString
+            If clsCustomerOrderLine.HasValue(row, "BackOrderNo") Then .BackOrderNo = row("BackOrderNo").ToString
+            If clsCustomerOrderLine.HasValue(row, "CustomerReference") Then .CustomerReference = row("CustomerReference").ToString
+            If clsCustomerOrderLine.HasValue(row, "OrderDate") Then .OrderDate = CDate(row("OrderDate"))
+            If clsCustomerOrderLine.HasValue(row, "CustomerID") Then .CustomerID = CLng(row("CustomerID"))
+            If clsCustomerOrderLine.HasValue(row, "ProspectID") Then .ProspectID = CLng(row("ProspectID"))
+            If clsCustomerOrderLine.HasValue(row, "EmployeeID") Then .EmployeeID = CLng(row("EmployeeID"))
+            If clsCustomerOrderLine.HasValue(row, "CustomerPickupFlag") Then .CustomerPickupFlag = CInt(row("CustomerPickupFlag"))
+            If clsCustomerOrderLine.HasValue(row, "DestinationID") Then .DestinationID = CLng(row("DestinationID"))
+            If clsCustomerOrderLine.HasValue(row, "DestinationManAddress") Then .DestinationManAddress = CInt(row("DestinationManAddress"))
+            If clsCustomerOrderLine.HasValue(row, "DestinationAddressID") Then .DestinationAddressID = CLng(row("DestinationAddressID"))
+            If clsCustomerOrderLine.HasValue(row, "DestinationAreaID") Then .DestinationAreaID = CLng(row("DestinationAreaID"))
+            If clsCustomerOrderLine.HasValue(row, "DestinationName") Then .DestinationName = row("DestinationName").ToString
+            If clsCustomerOrderLine.HasValue(row, "DestinationContactName") Then .DestinationContactName = row("DestinationContactName").ToString
+            If clsCustomerOrderLine.HasValue(row, "DestinationTelephoneNo") Then .DestinationTelephoneNo = row("DestinationTelephoneNo").ToString
+            If clsCustomerOrderLine.HasValue(row, "DeliveryDate") Then .DeliveryDate = CDate(row("DeliveryDate"))
+            If clsCustomerOrderLine.HasValue(row, "DeliveryTimeFrom") Then .DeliveryTimeFrom = CDate(row("DeliveryTimeFrom"))
+            If clsCustomerOrderLine.HasValue(row, "DeliveryTimeTo") Then .DeliveryTimeTo = CDate(row("DeliveryTimeTo"))
+            If clsCustomerOrderLine.HasValue(row, "DeliveryFlag") Then .DeliveryFlag = CType(CInt(Val(row("DeliveryFlag").ToString)), YesNoType)
+            If clsCustomerOrderLine.HasValue(row, "WarehouseID") Then .WarehouseID = CLng(row("WarehouseID"))
+            If clsCustomerOrderLine.HasValue(row, "DispatchBinID") Then .DispatchBinID = CLng(row("DispatchBinID"))
+            If clsCustomerOrderLine.HasValue(row, "OperationalStatusID") Then .OperationalStatusID = CLng(row("OperationalStatusID"))
+            If clsCustomerOrderLine.HasValue(row, "FinancialStatusID") Then .FinancialStatusID = CLng(row("FinancialStatusID"))
+            If clsCustomerOrderLine.HasValue(row, "OrderPrinted") Then .OrderPrinted = CInt(row("OrderPrinted"))
+            If clsCustomerOrderLine.HasValue(row, "DespatchDockedPrinted") Then .DespatchDockedPrinted = CInt(row("DespatchDockedPrinted"))
+            If clsCustomerOrderLine.HasValue(row, "SubTotal") Then .SubTotal = CDbl(row("SubTotal"))
+            If clsCustomerOrderLine.HasValue(row, "TotalExtraCharges") Then .TotalExtraCharges = CDbl(row("TotalExtraCharges"))
+            If clsCustomerOrderLine.HasValue(row, "Tax") Then .Tax = CDbl(row("Tax"))
+            If clsCustomerOrderLine.HasValue(row, "TotalAmount") Then .TotalAmount = CDbl(row("TotalAmount"))
+            If clsCustomerOrderLine.HasValue(row, "LocalSubTotal") Then .LocalSubTotal = CDbl(row("LocalSubTotal"))
+            If clsCustomerOrderLine.HasValue(row, "LocalTotalExtraCharges") Then .LocalTotalExtraCharges = CDbl(row("LocalTotalExtraCharges"))
+            If clsCustomerOrderLine.HasValue(row, "LocalTax") Then .LocalTax = CDbl(row("LocalTax"))
+            If clsCustomerOrderLine.HasValue(row, "LocalTotalAmount") Then .LocalTotalAmount = CDbl(row("LocalTotalAmount"))
+            If clsCustomerOrderLine.HasValue(row, "ExciseDutyAmount") Then .ExciseDutyAmount = CDec(row("ExciseDutyAmount"))
+            If clsCustomerOrderLine.HasValue(row, "IsExciseExempt") Then .IsExciseExempt = CInt(row("IsExciseExempt"))
+            If clsCustomerOrderLine.HasValue(row, "LastUpdated") Then .LastUpdated = CDate(row("LastUpdated"))
+            If clsCustomerOrderLine.HasValue(row, "LastUserID") Then .LastUserID = CLng(row("LastUserID"))
+            If clsCustomerOrderLine.HasValue(row, "ChargeZoneID") Then .ChargeZoneID = CLng(row("ChargeZoneID"))
+            If clsCustomerOrderLine.HasValue(row, "DeliveryRunID") Then .DeliveryRunID = CLng(row("DeliveryRunID"))
+            If clsCustomerOrderLine.HasValue(row, "DateEntered") Then .DateEntered = CDate(row("DateEntered"))
+            If clsCustomerOrderLine.HasValue(row, "EnteredByID") Then .EnteredByID = CLng(row("EnteredByID"))
+            If clsCustomerOrderLine.HasValue(row, "SalesmanID") Then .SalesmanID = CLng(row("SalesmanID"))
+            If clsCustomerOrderLine.HasValue(row, "SalesAreaID") Then .SalesAreaID = CLng(row("SalesAreaID"))
+            If clsCustomerOrderLine.HasValue(row, "TaxExemptFlag") Then .TaxExemptFlag = CType(CInt(Val(row("TaxExemptFlag").ToString)), YesNoType)
+            If clsCustomerOrderLine.HasValue(row, "TaxExempt") Then .TaxExempt = row("TaxExempt").ToString
+            If clsCustomerOrderLine.HasValue(row, "InvoiceID") Then .InvoiceID = CLng(row("InvoiceID"))
+            If clsCustomerOrderLine.HasValue(row, "CarrierID") Then .CarrierID = CLng(row("CarrierID"))
+            If clsCustomerOrderLine.HasValue(row, "CreditStock") Then .CreditStock = CType(CInt(Val(row("CreditStock").ToString)), YesNoType)
+            If clsCustomerOrderLine.HasValue(row, "IsDirectInvoice") Then .IsDirectInvoice = CType(CInt(Val(row("IsDirectInvoice").ToString)), YesNoType)
+            If clsCustomerOrderLine.HasValue(row, "IsCreditNote") Then .IsCreditNote = CType(CInt(Val(row("IsCreditNote").ToString)), YesNoType)
+            If clsCustomerOrderLine.HasValue(row, "QuoteID") Then .QuoteID = CLng(row("QuoteID"))
+            If clsCustomerOrderLine.HasValue(row, "CreditInvoiceID") Then .CreditInvoiceID = CLng(row("CreditInvoiceID"))
+            If clsCustomerOrderLine.HasValue(row, "CreditReasonID") Then .CreditReasonID = CLng(row("CreditReasonID"))
+            If clsCustomerOrderLine.HasValue(row, "Instructions") Then .Instructions = row("Instructions").ToString
+            If clsCustomerOrderLine.HasValue(row, "DespatchDate") Then .DespatchDate = CDate(row("DespatchDate"))
+            If clsCustomerOrderLine.HasValue(row, "InvoiceDate") Then .InvoiceDate = CDate(row("InvoiceDate"))
+            If clsCustomerOrderLine.HasValue(row, "TaxTypeID") Then .TaxTypeID = CLng(row("TaxTypeID"))
+            If clsCustomerOrderLine.HasValue(row, "SalesOrderID") Then .SalesOrderID = CLng(row("SalesOrderID"))
+            If clsCustomerOrderLine.HasValue(row, "AllowPartialBackorders") Then .AllowPartialBackorders = CType(CInt(Val(row("AllowPartialBackorders").ToString)), YesNoType)
+            If clsCustomerOrderLine.HasValue(row, "DeliveryRequired") Then .DeliveryRequired = CType(CInt(Val(row("DeliveryRequired").ToString)), YesNoType)
+            If clsCustomerOrderLine.HasValue(row, "AssignedToID") Then .AssignedToID = CLng(row("AssignedToID"))
+            If clsCustomerOrderLine.HasValue(row, "Operator") Then .Operator = row("Operator").ToString
+            If clsCustomerOrderLine.HasValue(row, "DespatchedByID") Then .DespatchedByID = CLng(row("DespatchedByID"))
+            If clsCustomerOrderLine.HasValue(row, "Notes") Then .Notes = row("Notes").ToString
+            If clsCustomerOrderLine.HasValue(row, "NumField1") Then .NumField1 = CLng(row("NumField1"))
+            If clsCustomerOrderLine.HasValue(row, "NumField2") Then .NumField2 = CLng(row("NumField2"))
+            If clsCustomerOrderLine.HasValue(row, "FlagField1") Then .FlagField1 = CType(CInt(Val(row("FlagField1").ToString)), YesNoType)
+            If clsCustomerOrderLine.HasValue(row, "FlagField2") Then .FlagField2 = CType(CInt(Val(row("FlagField2").ToString)), YesNoType)
+            If clsCustomerOrderLine.HasValue(row, "ConsignmentReference") Then .ConsignmentReference = row("ConsignmentReference").ToString
+            If clsCustomerOrderLine.HasValue(row, "BulkPickSlipID") Then .BulkPickSlipID = CLng(row("BulkPickSlipID"))
+            If clsCustomerOrderLine.HasValue(row, "TextField1") Then .TextField1 = row("TextField1").ToString
+            If clsCustomerOrderLine.HasValue(row, "TextField2") Then .TextField2 = row("TextField2").ToString
+            If clsCustomerOrderLine.HasValue(row, "TextField3") Then .TextField3 = row("TextField3").ToString
+            If clsCustomerOrderLine.HasValue(row, "SubcontractorID") Then .SubcontractorID = CLng(row("SubcontractorID"))
+            If clsCustomerOrderLine.HasValue(row, "TransportModeID") Then .TransportModeID = CLng(row("TransportModeID"))
+            If clsCustomerOrderLine.HasValue(row, "ReceiverPort") Then .ReceiverPort = row("ReceiverPort").ToString
+            If clsCustomerOrderLine.HasValue(row, "TotalCartons") Then .TotalCartons = CDec(row("TotalCartons"))
+            If clsCustomerOrderLine.HasValue(row, "WeighbridgeDocket") Then .WeighbridgeDocket = row("WeighbridgeDocket").ToString
+            If clsCustomerOrderLine.HasValue(row, "IsImported") Then .IsImported = CType(CInt(Val(row("IsImported").ToString)), YesNoType)
+            If clsCustomerOrderLine.HasValue(row, "OrderTypeID") Then .OrderTypeID = CLng(row("OrderTypeID"))
+            If clsCustomerOrderLine.HasValue(row, "MFGWarehouseID") Then .MFGWarehouseID = CLng(row("MFGWarehouseID"))
+            If clsCustomerOrderLine.HasValue(row, "ProFormaInvoiceID") Then .ProFormaInvoiceID = CLng(row("ProFormaInvoiceID"))
+            If clsCustomerOrderLine.HasValue(row, "ExportedDate") Then .ExportedDate = CDate(row("ExportedDate"))
+            If clsCustomerOrderLine.HasValue(row, "OrderChangedDate") Then .OrderChangedDate = CDate(row("OrderChangedDate"))
+            If clsCustomerOrderLine.HasValue(row, "ManCustomerName") Then .ManCustomerName = row("ManCustomerName").ToString
+            If clsCustomerOrderLine.HasValue(row, "ManCustomerAddress") Then .ManCustomerAddress = row("ManCustomerAddress").ToString
+            If clsCustomerOrderLine.HasValue(row, "ManCustomerContact") Then .ManCustomerContact = row("ManCustomerContact").ToString
+            If clsCustomerOrderLine.HasValue(row, "MaxNumberUsed") Then .MaxNumberUsed = CInt(row("MaxNumberUsed"))
+            If clsCustomerOrderLine.HasValue(row, "ExternalConsignmentNo") Then .ExternalConsignmentNo = row("ExternalConsignmentNo").ToString
+            If clsCustomerOrderLine.HasValue(row, "OrderSourceID") Then .OrderSourceID = CLng(row("OrderSourceID"))
+            If clsCustomerOrderLine.HasValue(row, "IncotermID") Then .IncotermID = CLng(row("IncotermID"))
+            If clsCustomerOrderLine.HasValue(row, "IndentPurchaseOrderID") Then .IndentPurchaseOrderID = CLng(row("IndentPurchaseOrderID"))
+            If clsCustomerOrderLine.HasValue(row, "ExternalID") Then .ExternalID = row("ExternalID").ToString
+            If clsCustomerOrderLine.HasValue(row, "CurrencyID") Then .CurrencyID = CLng(row("CurrencyID"))
+            If clsCustomerOrderLine.HasValue(row, "ExchangeRate") Then .ExchangeRate = CDec(row("ExchangeRate"))
+            If clsCustomerOrderLine.HasValue(row, "Reference") Then .Reference = row("Reference").ToString
+            If clsCustomerOrderLine.HasValue(row, "AllowReceiptByCarton") Then .AllowReceiptByCarton = CType(CInt(Val(row("AllowReceiptByCarton").ToString)), YesNoType)
+            If clsCustomerOrderLine.HasValue(row, "ActualDespatchDate") Then .ActualDespatchDate = CDate(row("ActualDespatchDate"))
+            If clsCustomerOrderLine.HasValue(row, "StockReOrderID") Then .StockReOrderID = CLng(row("StockReOrderID"))
+            If clsCustomerOrderLine.HasValue(row, "WebUserID") Then .WebUserID = CLng(row("WebUserID"))
+            If clsCustomerOrderLine.HasValue(row, "ManCustAddressFlag") Then .ManCustAddressFlag = CType(CInt(Val(row("ManCustAddressFlag").ToString)), YesNoType)
+            If clsCustomerOrderLine.HasValue(row, "TemplateID") Then .TemplateID = CLng(row("TemplateID"))
+            If clsCustomerOrderLine.HasValue(row, "CarrierLabelFileName") Then .CarrierLabelFileName = row("CarrierLabelFileName").ToString
+            If clsCustomerOrderLine.HasValue(row, "BoxNumber") Then .BoxNumber = CInt(row("BoxNumber"))
+            If clsCustomerOrderLine.HasValue(row, "SourceID") Then .SourceID = CLng(row("SourceID"))
+            If clsCustomerOrderLine.HasValue(row, "ServiceID") Then .ServiceID = CLng(row("ServiceID"))
+            If clsCustomerOrderLine.HasValue(row, "OrderLinesTypeID") Then .OrderLinesTypeID = CLng(row("OrderLinesTypeID"))
+            If clsCustomerOrderLine.HasValue(row, "FreightCost") Then .FreightCost = CDec(row("FreightCost"))
+            If clsCustomerOrderLine.HasValue(row, "IsTransfer") Then .IsTransfer = CType(CInt(Val(row("IsTransfer").ToString)), YesNoType)
+            If clsCustomerOrderLine.HasValue(row, "OriginalID") Then ._OriginalID = CLng(row("OriginalID"))
+            If clsCustomerOrderLine.HasValue(row, "CreateBackOrder") Then ._CreateBackOrder = CBool(row("CreateBackOrder"))
+            If clsCustomerOrderLine.HasValue(row, "WarehouseSingleBin") Then ._WarehouseSingleBin = CBool(row("WarehouseSingleBin"))
+            If clsCustomerOrderLine.HasValue(row, "WarehouseInStocktake") Then ._WarehouseInStocktake = CBool(row("WarehouseInStocktake"))
+            If clsCustomerOrderLine.HasValue(row, "WarehouseDespatchLocationID") Then ._WarehouseDespatchLocationID = CLng(row("WarehouseDespatchLocationID"))
+            If clsCustomerOrderLine.HasValue(row, "WarehouseRFFlag") Then ._WarehouseRFFlag = CType(CInt(Val(row("WarehouseRFFlag").ToString)), YesNoType)
+            If clsCustomerOrderLine.HasValue(row, "CreditSalesOrderID") Then ._CreditSalesOrderID = CLng(row("CreditSalesOrderID"))
+            If clsCustomerOrderLine.HasValue(row, "CreditInvoiceTotal") Then ._CreditInvoiceTotal = CDbl(row("CreditInvoiceTotal"))
+            If clsCustomerOrderLine.HasValue(row, "HasRefreshed") Then ._HasRefreshed = CBool(row("HasRefreshed"))
+            If clsCustomerOrderLine.HasValue(row, "OrigOperationalStatusID") Then ._OrigOperationalStatusID = CLng(row("OrigOperationalStatusID"))
+            If clsCustomerOrderLine.HasValue(row, "PrintPickingSlip") Then ._PrintPickingSlip = CBool(row("PrintPickingSlip"))
+            If clsCustomerOrderLine.HasValue(row, "PrintPickingSlipWeb") Then ._PrintPickingSlipWeb = CBool(row("PrintPickingSlipWeb"))
+            If clsCustomerOrderLine.HasValue(row, "IsQuote_Accepted") Then ._IsQuote_Accepted = CBool(row("IsQuote_Accepted"))
+            If clsCustomerOrderLine.HasValue(row, "HasFleetDetails") Then ._HasFleetDetails = CBool(row("HasFleetDetails"))
+            If clsCustomerOrderLine.HasValue(row, "BackOrdersNonFinancial") Then ._BackOrdersNonFinancial = CBool(row("BackOrdersNonFinancial"))
+            If clsCustomerOrderLine.HasValue(row, "FinanceDetails") Then ._FinanceDetails = CBool(row("FinanceDetails"))
+            If clsCustomerOrderLine.HasValue(row, "PromotionProductID") Then ._PromotionProductID = CLng(row("PromotionProductID"))
+            If clsCustomerOrderLine.HasValue(row, "UsePromotionPricing") Then ._UsePromotionPricing = CBool(row("UsePromotionPricing"))
+            If clsCustomerOrderLine.HasValue(row, "SubcontractorZoneID") Then ._SubcontractorZoneID = CLng(row("SubcontractorZoneID"))
+            If clsCustomerOrderLine.HasValue(row, "decCubicConversionUnit") Then ._decCubicConversionUnit = CDec(row("decCubicConversionUnit"))
+            If clsCustomerOrderLine.HasValue(row, "CreateStockInWMS") Then ._CreateStockInWMS = CBool(row("CreateStockInWMS"))
+            If clsCustomerOrderLine.HasValue(row, "WMSPrincipalID") Then ._WMSPrincipalID = CLng(row("WMSPrincipalID"))
+            If clsCustomerOrderLine.HasValue(row, "EditingInvoiced") Then ._EditingInvoiced = CBool(row("EditingInvoiced"))
+            If clsCustomerOrderLine.HasValue(row, "PreferredManifestID") Then ._PreferredManifestID = CLng(row("PreferredManifestID"))
+            If clsCustomerOrderLine.HasValue(row, "GUID") Then .GUID = If(TypeOf row("GUID") Is Guid, DirectCast(row("GUID"), Guid), New Guid(row("GUID").ToString))
+            If clsCustomerOrderLine.HasValue(row, "VersionNo") Then .VersionNo = CLng(row("VersionNo"))
+        End With
     End Sub
 
 End Class

@@ -43,7 +43,7 @@ Public Class clsSalesOrderExtraCharge
                 Case TrueFalseErrorType._False
                     For Each row As DataRow In dtsDataset.Tables(0).Rows
                         Dim typCharge As New cls_SalesOrderExtraCharge
-                        clsCustomerOrderLine.FillFromRow(typCharge, row)
+                        Fill_SalesOrderExtraCharge(typCharge, row)
                         lstCharges.Add(typCharge)
                     Next
                     typSalesOrder.SalesOrderExtraCharges = lstCharges.ToArray
@@ -65,7 +65,7 @@ Public Class clsSalesOrderExtraCharge
             bSuccess = typConnection.dbcConnector.ExecTransaction("DELETE FROM [" & sTable & "] WHERE SalesOrderID = " & typSalesOrder.ID)
             If Not bSuccess OrElse typSalesOrder.SalesOrderExtraCharges Is Nothing Then Return bSuccess
             For Each typCharge As cls_SalesOrderExtraCharge In typSalesOrder.SalesOrderExtraCharges
-                bSuccess = (clsCustomerOrderLine.SaveMembers(typCharge, sTable, 0, New Dictionary(Of String, Object) From {{"SalesOrderID", typSalesOrder.ID}}, typConnection) > 0)
+                bSuccess = (clsCustomerOrderLine.SaveColumns(Columns_SalesOrderExtraCharge(typCharge), sTable, 0, New Dictionary(Of String, Object) From {{"SalesOrderID", typSalesOrder.ID}}, typConnection) > 0)
                 If Not bSuccess Then Exit For
             Next
         Catch ex As Exception
@@ -73,6 +73,36 @@ Public Class clsSalesOrderExtraCharge
             bSuccess = False
         End Try
         Return bSuccess
+    End Function
+
+    ''' <summary>
+    ''' Fills the cls_SalesOrderExtraCharge from the row, column by column: each column the row holds and that is not
+    ''' empty fills the member of its name, or the member of its name with a leading underscore
+    ''' (a looked-up column); the other members keep their values.
+    ''' </summary>
+    Private Shared Sub Fill_SalesOrderExtraCharge(ByVal typCharge As cls_SalesOrderExtraCharge, ByVal row As DataRow)
+        With typCharge
+            If clsCustomerOrderLine.HasValue(row, "ChargeCode") Then ._ChargeCode = row("ChargeCode").ToString
+            If clsCustomerOrderLine.HasValue(row, "ChargeDesc") Then ._ChargeDesc = row("ChargeDesc").ToString
+            If clsCustomerOrderLine.HasValue(row, "Tax") Then .Tax = CDbl(row("Tax"))
+            If clsCustomerOrderLine.HasValue(row, "ChargeTotal") Then .ChargeTotal = CDbl(row("ChargeTotal"))
+            If clsCustomerOrderLine.HasValue(row, "DiscAmount") Then .DiscAmount = CDbl(row("DiscAmount"))
+            If clsCustomerOrderLine.HasValue(row, "ChargeID") Then .ChargeID = CLng(row("ChargeID"))
+            If clsCustomerOrderLine.HasValue(row, "ChargeTaxID") Then .ChargeTaxID = CLng(row("ChargeTaxID"))
+        End With
+    End Sub
+
+    ''' <summary>
+    ''' The columns the cls_SalesOrderExtraCharge is saved to, column by column: each stored member (not ID, not the
+    ''' looked-up ones with a leading underscore) under its own name.
+    ''' </summary>
+    Private Shared Function Columns_SalesOrderExtraCharge(ByVal typCharge As cls_SalesOrderExtraCharge) As Dictionary(Of String, Object)
+        Return New Dictionary(Of String, Object) From {
+            {"Tax", typCharge.Tax},
+            {"ChargeTotal", typCharge.ChargeTotal},
+            {"DiscAmount", typCharge.DiscAmount},
+            {"ChargeID", typCharge.ChargeID},
+            {"ChargeTaxID", typCharge.ChargeTaxID}}
     End Function
 
 End Class

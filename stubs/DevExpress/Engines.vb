@@ -1,4 +1,4 @@
-' Stand-in for DevExpress on plain Windows Forms: DevExpress.Pdf, DevExpress.XtraRichEdit, DevExpress.XtraScheduler and
+' Stand-in for DevExpress on plain Windows Forms: DevExpress.Pdf, DevExpress.XtraPdfViewer, DevExpress.XtraRichEdit, DevExpress.XtraScheduler and
 ' DevExpress.DataAccess. The PDF processor and the scheduler are renderers and are not rebuilt: the processor loads and
 ' saves the document's bytes as they are, its bitmaps are blank pages and Print has no device; the scheduler control
 ' holds its storage, mappings and work days. The rich edit control is a RichTextBox (RTF and plain text), and
@@ -94,6 +94,34 @@ Namespace DevExpress.Pdf
         End Sub
         Public Sub Dispose() Implements IDisposable.Dispose
             CloseDocument()
+        End Sub
+    End Class
+
+End Namespace
+
+Namespace DevExpress.XtraPdfViewer
+
+    ''' <summary>The PDF viewer control: it loads, prints and closes documents through DevExpress.Pdf.PdfDocumentProcessor
+    ''' (the pages are not drawn: see the file's top).</summary>
+    Public Class PdfViewer
+        Inherits Control
+        Private ReadOnly _processor As New DevExpress.Pdf.PdfDocumentProcessor
+        Public Property ShowPrintStatusDialog As Boolean = True
+        Public Sub LoadDocument(ByVal stream As IO.Stream)
+            _processor.LoadDocument(stream)
+        End Sub
+        Public Sub LoadDocument(ByVal sPath As String)
+            _processor.LoadDocument(sPath)
+        End Sub
+        Public Sub Print(ByVal settings As DevExpress.Pdf.PdfPrinterSettings)
+            _processor.Print(settings)
+        End Sub
+        Public Sub CloseDocument()
+            _processor.CloseDocument()
+        End Sub
+        Protected Overrides Sub Dispose(disposing As Boolean)
+            If disposing Then _processor.Dispose()
+            MyBase.Dispose(disposing)
         End Sub
     End Class
 
