@@ -11,5 +11,5 @@ set +e
 xvfb-run -a mono "$RUNNER" $TESTS -parallel none -noshadow | tee /tmp/lantavia-tests.txt
 RC=${PIPESTATUS[0]}
 # The plain closing line: totals over every test assembly.
-grep -oE "Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+" /tmp/lantavia-tests.txt | awk -F'[:,] *' '{t+=$2; e+=$4; f+=$6} END {printf "%d passed, %d failed\n", t-e-f, e+f}'
+grep -oE "Total: +[0-9]+, Errors: +[0-9]+, Failed: +[0-9]+" /tmp/lantavia-tests.txt | awk -F'[:,] *' '{t+=$2; e+=$4; f+=$6} END {printf "%d passed, %d failed\n", t-e-f, e+f}'
 exit $RC

@@ -3,6 +3,7 @@ Imports System.Net
 Imports System.Net.Sockets
 Imports System.Text
 Imports LANTAVIA.Entities
+Imports LANTAVIA.Enums
 Imports TalleRel
 Imports Xunit
 
@@ -15,6 +16,7 @@ Public Class ServerTests
     Private Const cServerName As String = "TALLEREL-TEST"
     Private Const cWebPort As Integer = 5181
     Private Const cUserControlPort As Integer = 5182
+    Private Const cSmtpPort As Integer = 5183
     Private Shared _bPrepared As Boolean = False
 
     ''' <summary>
@@ -31,6 +33,14 @@ Public Class ServerTests
         typServerInfo.Databases.Add(New IniFile.cls_Database With {.DatabaseCode = "MAIN", .ServerIPAddress = "127.0.0.1", .ClientIPAddress = "127.0.0.1", .DatabaseName = "LANTAVIA", .UserName = "sa", .Password = "sa"})
         Assert.True(New IniFile.Processor(Mod_Global.gchlHandler).WriteIniFile(typServerInfo))
         Mod_Global.Initialise()
+        ' The e-mail settings, read once and kept: live mode, this machine's SMTP port, the line statuses.
+        Dim dbcMain As DBConnector.SQLServer = MainDatabase()
+        Assert.True(dbcMain.ExecSQL("INSERT INTO [Param] ([Param], [Code], [TextField1]) VALUES ('SYS_PREFERENCES', 'LIVE_MODE', '1') " &
+                                    "INSERT INTO [Param] ([Param], [Code], [Description], [TextField1], [NumField1], [NumField2], [NumField6]) VALUES ('EMAIL_SETUP', 'SMTP', 'server@example.com', '127.0.0.1', 1, " & cSmtpPort & ", 1) " &
+                                    "INSERT INTO [Param] ([Param], [Code], [NumField1]) VALUES ('EMAILLOGDETAIL_STATUS', 'OUTSTANDING', " & CInt(EnumEmailLogDetailStatus.Outstanding) & ") " &
+                                    "INSERT INTO [Param] ([Param], [Code], [NumField1]) VALUES ('EMAILLOGDETAIL_STATUS', 'WAITING', " & CInt(EnumEmailLogDetailStatus.Waiting) & ") " &
+                                    "INSERT INTO [Param] ([Param], [Code], [NumField1]) VALUES ('EMAILLOGDETAIL_STATUS', 'COMPLETED', " & CInt(EnumEmailLogDetailStatus.Completed) & ")"))
+        dbcMain.CloseDatabase()
         _bPrepared = True
     End Sub
 
@@ -158,6 +168,71 @@ Public Class ServerTests
         Assert.True(New clsServer().ProcessTalleRelTasks())
 
         Assert.True(WaitFor(Function() RowCount("SELECT * FROM [ServerQueue]") = 0))
+    End Sub
+
+    Private Shared Function StatusID(ByVal sCode As String) As Long
+        Dim dbcMain As DBConnector.SQLServer = MainDatabase()
+        Dim lID As Long = CLng(dbcMain.GetDataSet("SELECT [ID] FROM [Param] WHERE [Param] = 'EMAILLOGDETAIL_STATUS' AND [Code] = '" & sCode & "'").Tables(0).Rows(0)(0))
+        dbcMain.CloseDatabase()
+        Return lID
+    End Function
+
+    ''' <summary>
+    ''' An SMTP server on this machine that takes one message and returns the conversation.
+    ''' </summary>
+    Private Shared Function ReceiveOneMail(ByVal tcpListener As TcpListener) As String
+        Dim sbConversation As New StringBuilder
+        Using tcpClient As TcpClient = tcpListener.AcceptTcpClient()
+            Dim stmClient As NetworkStream = tcpClient.GetStream()
+            Dim srdClient As New StreamReader(stmClient, Encoding.ASCII)
+            Dim swrClient As New StreamWriter(stmClient, Encoding.ASCII) With {.AutoFlush = True, .NewLine = vbCrLf}
+            swrClient.WriteLine("220 localhost")
+            Do
+                Dim sLine As String = srdClient.ReadLine()
+                If sLine Is Nothing Then Exit Do
+                sbConversation.AppendLine(sLine)
+                Select Case sLine.Split(" "c)(0).ToUpper
+                    Case "DATA"
+                        swrClient.WriteLine("354 go on")
+                        Do
+                            sLine = srdClient.ReadLine()
+                            sbConversation.AppendLine(sLine)
+                        Loop Until sLine Is Nothing OrElse sLine = "."
+                        swrClient.WriteLine("250 queued")
+                    Case "QUIT"
+                        swrClient.WriteLine("221 bye")
+                        Exit Do
+                    Case Else
+                        swrClient.WriteLine("250 ok")
+                End Select
+            Loop
+        End Using
+        Return sbConversation.ToString
+    End Function
+
+    <Fact>
+    Public Sub MailServerSendsAWaitingLineToItsReceiverAndCompletesIt()
+        Dim dbcMain As DBConnector.SQLServer = MainDatabase()
+        Assert.True(dbcMain.ExecSQL("INSERT INTO [EmailLogHeader] ([RunningNo]) VALUES ('T1')"))
+        Dim lHeaderID As Long = CLng(dbcMain.GetDataSet("SELECT MAX([ID]) FROM [EmailLogHeader]").Tables(0).Rows(0)(0))
+        Assert.True(dbcMain.ExecSQL("INSERT INTO [EmailLogLines] ([HeaderID], [Subject], [Emailbody], [StatusID], [GroupStatusID]) VALUES (" & lHeaderID & ", 'Invoice 42', 'Please find it attached.', " & StatusID("WAITING") & ", " & StatusID("WAITING") & ")"))
+        Dim lLineID As Long = CLng(dbcMain.GetDataSet("SELECT MAX([ID]) FROM [EmailLogLines]").Tables(0).Rows(0)(0))
+        Assert.True(dbcMain.ExecSQL("INSERT INTO [EmailLogLineAddress] ([EmailLogLineID], [EmailAddress], [StatusID]) VALUES (" & lLineID & ", 'customer@example.com', " & StatusID("WAITING") & ")"))
+        dbcMain.CloseDatabase()
+
+        Dim tcpListener As New TcpListener(IPAddress.Loopback, cSmtpPort)
+        tcpListener.Start()
+        Try
+            Dim tskMail As Task(Of String) = Task.Run(Function() ReceiveOneMail(tcpListener))
+            Call New SystemFunction.clsMailServer().Start()
+
+            Assert.True(tskMail.Wait(30000))
+            Assert.Contains("RCPT TO:<customer@example.com>", tskMail.Result)
+            Assert.Contains("Subject: Invoice 42", tskMail.Result)
+            Assert.True(WaitFor(Function() RowCount("SELECT * FROM [EmailLogLines] WHERE [ID] = " & lLineID & " AND [StatusID] = " & StatusID("COMPLETED")) = 1))
+        Finally
+            tcpListener.Stop()
+        End Try
     End Sub
 
     <Fact>
