@@ -10,7 +10,7 @@ Imports Xunit
 ''' <summary>
 ''' The server (003) as clsService starts it, on the settings file the configuration tool writes
 ''' (IniFile) and the database stand-in: the refused licence check, and behind it the web host,
-''' the user control server, the server queue and the installer.
+''' the user control server, the server queue, the e-mail and print processors and the installer.
 ''' </summary>
 Public Class ServerTests
     Private Const cServerName As String = "TALLEREL-TEST"
@@ -233,6 +233,17 @@ Public Class ServerTests
         Finally
             tcpListener.Stop()
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub PrintServerPrintsAQueuedRequestAndRemovesIt()
+        Dim dbcMain As DBConnector.SQLServer = MainDatabase()
+        Assert.True(dbcMain.ExecSQL("INSERT INTO [PrintRequest] ([DocumentID], [DocumentType], [RequestDate], [UserID], [Copies]) VALUES (1, " & CInt(EnumPrintRequestDocumentType.Consignment) & ", GETDATE(), 1, 1)"))
+        dbcMain.CloseDatabase()
+
+        Call New SystemFunction.clsPrintServer().Start()
+
+        Assert.True(WaitFor(Function() RowCount("SELECT * FROM [PrintRequest]") = 0))
     End Sub
 
     <Fact>
