@@ -90,7 +90,7 @@ Public Class ServerTests
     End Class
 
     <Fact>
-    Public Sub WebHostStoresAPostedFileAndGivesItBack()
+    Public Sub WebHostStoresAPostedFileGivesItBackAndDeletesIt()
         Dim svcServer As New ServiceUnderTest
         svcServer.StartAsServiceManagerDoes()
         Try
@@ -108,6 +108,34 @@ Public Class ServerTests
             Assert.Equal(New Byte() {1, 2, 3, 250}, typFile.FileContent)
             Assert.Equal("POD_C100_1.png", typFile.Filename)
             Assert.Equal(HttpStatusCode.NotFound, apiHelper.GetFile(sUrl & "GetFile", sFolder & "POD_NONE.png").StatusCode)
+
+            Assert.True(apiHelper.DeleteFile(sUrl & "DeleteFile", sFolder & "POD_C100_1.png").IsSuccessStatusCode)
+            Assert.Equal(HttpStatusCode.NotFound, apiHelper.GetFile(sUrl & "GetFile", sFolder & "POD_C100_1.png").StatusCode)
+        Finally
+            svcServer.StopAsServiceManagerDoes()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub WebHostKeepsADocumentStorageFileByRecordAndRemovesIt()
+        Dim svcServer As New ServiceUnderTest
+        svcServer.StartAsServiceManagerDoes()
+        Try
+            Dim apiHelper As New CommonLibrary.APIHelper
+            Dim sUrl As String = "http://127.0.0.1:" & cWebPort & "/api/DocumentStorage/"
+            ' As clsDocumentStorage sends them: the record under the client's database code, read
+            ' back by its ID alone and removed by ID and code.
+            Dim typDocument As New cls_DocumentStorage With {.ID = 7, .Filename = "Invoice 42.pdf", ._FileContent = {37, 80, 68, 70}, ._FileContent_Changed = True}
+            Assert.True(apiHelper.SaveDocumentStorage(sUrl & "SaveDocumentStorage/MAIN", New With {.DocumentStorage = typDocument}).IsSuccessStatusCode)
+
+            Dim hrmAnswer As Http.HttpResponseMessage = apiHelper.GetDocumentStorage(sUrl & "GetDocumentStorage", "7", "")
+            Assert.True(hrmAnswer.IsSuccessStatusCode)
+            Dim typFile As cls_FileStructure = Newtonsoft.Json.JsonConvert.DeserializeObject(Of cls_FileStructure)(hrmAnswer.Content.ReadAsStringAsync.Result)
+            Assert.Equal(New Byte() {37, 80, 68, 70}, typFile.FileContent)
+            Assert.Equal("Invoice 42.pdf", typFile.Filename)
+
+            Assert.True(apiHelper.RemoveDocumentStorage(sUrl & "RemoveDocumentStorage", "7", "MAIN").IsSuccessStatusCode)
+            Assert.Equal(HttpStatusCode.NotFound, apiHelper.GetDocumentStorage(sUrl & "GetDocumentStorage", "7", "").StatusCode)
         Finally
             svcServer.StopAsServiceManagerDoes()
         End Try
