@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Windows.Forms
 Imports LANTAVIA.Interfaces
 
 ''' <summary>

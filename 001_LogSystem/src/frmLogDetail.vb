@@ -1,6 +1,3 @@
-Imports System.Windows.Forms
-Imports System.Drawing
-
 ''' <summary>
 ''' One log entry in full, opened from frmLogViewer; Previous and Next move the viewer's
 ''' selection (newer and older entries) and show the entry selected there.

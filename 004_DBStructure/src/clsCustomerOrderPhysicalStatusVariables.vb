@@ -1,4 +1,3 @@
-Option Explicit On
 Imports LANTAVIA.Enums
 Imports LANTAVIA.Entities
 Imports LANTAVIA.Interfaces

@@ -18,24 +18,30 @@ Public Class clsDebtor_ML
         Try
             Dim lstValues As New List(Of String)
             With typDebtor
-                lstValues.Add(typConnection.dbcConnector.Str2SQL(.DebtorNo))
-                lstValues.Add(typConnection.dbcConnector.Str2SQL(.DebtorName))
-                lstValues.Add(typConnection.dbcConnector.Str2SQL(.PostalContactPerson))
-                lstValues.Add(typConnection.dbcConnector.Str2SQL(.OperationalContactPerson))
-                lstValues.Add(typConnection.dbcConnector.Str2SQL(.Notes))
-                lstValues.Add(typConnection.dbcConnector.Str2SQL(.TaxExempt))
-                lstValues.Add(typConnection.dbcConnector.Str2SQL(.UserDef1))
-                lstValues.Add(typConnection.dbcConnector.Str2SQL(.UserDef2))
-                lstValues.Add(typConnection.dbcConnector.Str2SQL(.UserDef3))
-                lstValues.Add(typConnection.dbcConnector.Str2SQL(.UserDef4))
-                lstValues.Add(typConnection.dbcConnector.Str2SQL(.CompBranch))
+                lstValues.Add(.DebtorNo)
+                lstValues.Add(.DebtorName)
+                lstValues.Add(.PostalContactPerson)
+                lstValues.Add(.OperationalContactPerson)
+                lstValues.Add(.Notes)
+                lstValues.Add(.TaxExempt)
+                lstValues.Add(.UserDef1)
+                lstValues.Add(.UserDef2)
+                lstValues.Add(.UserDef3)
+                lstValues.Add(.UserDef4)
+                lstValues.Add(.CompBranch)
             End With
-            Dim sWhere As String = " WHERE [DebtorID] = " & typDebtor.ID & " AND [LanguageID] = " & typConnection.chlHandler.Language.CurrentLanguageID
+            Dim htParameters As New Hashtable
+            htParameters("@DebtorID") = typDebtor.ID
+            htParameters("@LanguageID") = typConnection.chlHandler.Language.CurrentLanguageID
+            For i As Integer = 0 To _sColumns.Length - 1
+                htParameters("@" & _sColumns(i)) = If(lstValues(i), "")
+            Next
+            Dim sWhere As String = " WHERE [DebtorID] = @DebtorID AND [LanguageID] = @LanguageID"
             Dim sSQL As String = " IF EXISTS (SELECT [ID] FROM [Debtor_ML]" & sWhere & ")" & vbNewLine
-            sSQL &= "  UPDATE [Debtor_ML] SET " & String.Join(", ", _sColumns.Select(Function(sColumn, i) "[" & sColumn & "] = " & lstValues(i))) & sWhere & vbNewLine
+            sSQL &= "  UPDATE [Debtor_ML] SET " & String.Join(", ", _sColumns.Select(Function(sColumn) "[" & sColumn & "] = @" & sColumn)) & sWhere & vbNewLine
             sSQL &= " ELSE" & vbNewLine
-            sSQL &= "  INSERT INTO [Debtor_ML] ([DebtorID], [LanguageID], [" & String.Join("], [", _sColumns) & "]) VALUES (" & typDebtor.ID & ", " & typConnection.chlHandler.Language.CurrentLanguageID & ", " & String.Join(", ", lstValues) & ")" & vbNewLine
-            If typConnection.dbcConnector.ExecTransaction(sSQL) Then Return True
+            sSQL &= "  INSERT INTO [Debtor_ML] ([DebtorID], [LanguageID], [" & String.Join("], [", _sColumns) & "]) VALUES (@DebtorID, @LanguageID, @" & String.Join(", @", _sColumns) & ")" & vbNewLine
+            If typConnection.dbcConnector.ExecTransaction(sSQL, htParameters) Then Return True
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)

@@ -67,7 +67,7 @@ Public Class clsMFGJobProcess
     ''' </summary>
     Public Function UpdateMFG_JobReplaceProductID(ByVal typProcess As cls_MFG_BOMProcess) As Boolean
         Try
-            Return _typConnection.dbcConnector.ExecTransaction(" UPDATE [MFG_JobProcess] SET [ReplaceProductID] = " & typProcess.ReplaceProductID & " WHERE [ID] = " & typProcess.ID)
+            Return _typConnection.dbcConnector.ExecTransaction(" UPDATE [MFG_JobProcess] SET [ReplaceProductID] = @ReplaceProductID WHERE [ID] = @ID", New Hashtable From {{"@ReplaceProductID", typProcess.ReplaceProductID}, {"@ID", typProcess.ID}})
         Catch ex As Exception
             _typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try

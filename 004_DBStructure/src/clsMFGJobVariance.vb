@@ -75,26 +75,30 @@ Public Class clsMFGJobVariance
     ''' </summary>
     Public Function SaveVariances(ByVal typMFGJob As cls_MFG_Job) As Boolean
         Try
-            If Not _typConnection.dbcConnector.ExecTransaction(" DELETE FROM [MFG_JobVariance] WHERE [JobID] = " & typMFGJob.ID) Then Return False
+            If Not _typConnection.dbcConnector.ExecTransaction(" DELETE FROM [MFG_JobVariance] WHERE [JobID] = @JobID", New Hashtable From {{"@JobID", typMFGJob.ID}}) Then Return False
             If typMFGJob.VarianceLines Is Nothing Then Return True
             For Each typLine As cls_MFG_JobVariance In typMFGJob.VarianceLines
                 typLine.JobID = typMFGJob.ID
-                Dim lstValues As New List(Of String)
-                lstValues.Add(Convert.ToString(typLine.JobID, Globalization.CultureInfo.InvariantCulture))
-                lstValues.Add(Convert.ToString(typLine.ProductID, Globalization.CultureInfo.InvariantCulture))
-                lstValues.Add(Convert.ToString(typLine.NewProductID, Globalization.CultureInfo.InvariantCulture))
-                lstValues.Add(If(typLine.DateChanged = Date.MinValue, "NULL", _typConnection.dbcConnector.Date2SQL(typLine.DateChanged)))
-                lstValues.Add(Convert.ToString(typLine.Quantity, Globalization.CultureInfo.InvariantCulture))
-                lstValues.Add(Convert.ToString(typLine.ReasonID, Globalization.CultureInfo.InvariantCulture))
-                lstValues.Add(_typConnection.dbcConnector.Str2SQL(typLine.ReasonDesc))
-                lstValues.Add(Convert.ToString(typLine.NewQuantity, Globalization.CultureInfo.InvariantCulture))
-                lstValues.Add(If(typLine.DateRequired = Date.MinValue, "NULL", _typConnection.dbcConnector.Date2SQL(typLine.DateRequired)))
-                lstValues.Add(Convert.ToString(typLine.UserID, Globalization.CultureInfo.InvariantCulture))
-                lstValues.Add(Convert.ToString(typLine.EmployeeID, Globalization.CultureInfo.InvariantCulture))
-                lstValues.Add(Convert.ToString(typLine.PrintVersion, Globalization.CultureInfo.InvariantCulture))
-                lstValues.Add(Convert.ToString(typLine.VariationType, Globalization.CultureInfo.InvariantCulture))
-                lstValues.Add(Convert.ToString(typLine.AmountAllocated, Globalization.CultureInfo.InvariantCulture))
-                If Not _typConnection.dbcConnector.ExecTransaction(" INSERT INTO [MFG_JobVariance] ([" & String.Join("], [", _sColumns) & "]) VALUES (" & String.Join(", ", lstValues) & ") ") Then Return False
+                Dim lstValues As New List(Of Object)
+                lstValues.Add(typLine.JobID)
+                lstValues.Add(typLine.ProductID)
+                lstValues.Add(typLine.NewProductID)
+                lstValues.Add(If(typLine.DateChanged = Date.MinValue, DBNull.Value, CObj(typLine.DateChanged)))
+                lstValues.Add(typLine.Quantity)
+                lstValues.Add(typLine.ReasonID)
+                lstValues.Add(If(typLine.ReasonDesc, ""))
+                lstValues.Add(typLine.NewQuantity)
+                lstValues.Add(If(typLine.DateRequired = Date.MinValue, DBNull.Value, CObj(typLine.DateRequired)))
+                lstValues.Add(typLine.UserID)
+                lstValues.Add(typLine.EmployeeID)
+                lstValues.Add(typLine.PrintVersion)
+                lstValues.Add(typLine.VariationType)
+                lstValues.Add(typLine.AmountAllocated)
+                Dim htParameters As New Hashtable
+                For i As Integer = 0 To _sColumns.Length - 1
+                    htParameters("@" & _sColumns(i)) = lstValues(i)
+                Next
+                If Not _typConnection.dbcConnector.ExecTransaction(" INSERT INTO [MFG_JobVariance] ([" & String.Join("], [", _sColumns) & "]) VALUES (@" & String.Join(", @", _sColumns) & ") ", htParameters) Then Return False
             Next
             Return True
         Catch ex As Exception

@@ -329,8 +329,9 @@ Public Class clsProductWarehouseBatchBin
                 Dim decTake As Decimal = Math.Min(decFree, decRemainSOH)
                 AddBatchLine(dtsLines, dtsBatchDetails, iLine, sLineIDField, sQtyField, rowStock, decTake, decConv)
                 If bReserve Then
-                    Dim sReserve As String = GetSQL_IncreaseAmounts(CDbl(decTake), 0, lBinRowID, typConnection)
-                    If Not If(typConnection.dbcConnector.IsInTransaction, typConnection.dbcConnector.ExecTransaction(sReserve), typConnection.dbcConnector.ExecSQL(sReserve)) Then Exit For
+                    Dim sReserve As String = " UPDATE [WMS_ProdWHBatchBin] SET [ReservedQty] = [ReservedQty] + @ReservedQty WHERE [ID] = @ID "
+                    Dim htReserve As New Hashtable From {{"@ReservedQty", decTake}, {"@ID", lBinRowID}}
+                    If Not If(typConnection.dbcConnector.IsInTransaction, typConnection.dbcConnector.ExecTransaction(sReserve, htReserve), typConnection.dbcConnector.ExecSQL(sReserve, htReserve)) Then Exit For
                 End If
                 decRemainSOH -= decTake
             Next

@@ -124,8 +124,8 @@ Public Class clsPurchaseOrderLine
             For Each typLine As cls_PurchaseOrderLine In typPurchaseOrder.PurchaseOrderLines
                 If typLine._IsDeleted Then
                     If typLine.ID > 0 Then
-                        If Not typConnection.dbcConnector.ExecTransaction("DELETE FROM PurchaseOrderBatchDetail WHERE PurchaseOrderLineID = " & typLine.ID) Then Return False
-                        If Not typConnection.dbcConnector.ExecTransaction("DELETE FROM PurchaseOrderLine WHERE ID = " & typLine.ID) Then Return False
+                        If Not typConnection.dbcConnector.ExecTransaction("DELETE FROM PurchaseOrderBatchDetail WHERE PurchaseOrderLineID = @ID", New Hashtable From {{"@ID", typLine.ID}}) Then Return False
+                        If Not typConnection.dbcConnector.ExecTransaction("DELETE FROM PurchaseOrderLine WHERE ID = @ID", New Hashtable From {{"@ID", typLine.ID}}) Then Return False
                     End If
                     Continue For
                 End If

@@ -62,7 +62,7 @@ Public Class clsSalesOrderExtraCharge
     Public Shared Function SaveSalesOrderExtraCharges(ByVal typSalesOrder As cls_SalesOrder, ByVal typConnection As IConnectionVars, Optional ByVal sTable As String = "SalesOrderExtraCharge") As Boolean
         Dim bSuccess As Boolean = False
         Try
-            bSuccess = typConnection.dbcConnector.ExecTransaction("DELETE FROM [" & sTable & "] WHERE SalesOrderID = " & typSalesOrder.ID)
+            bSuccess = typConnection.dbcConnector.ExecTransaction("DELETE FROM [" & sTable & "] WHERE SalesOrderID = @SalesOrderID", New Hashtable From {{"@SalesOrderID", typSalesOrder.ID}})
             If Not bSuccess OrElse typSalesOrder.SalesOrderExtraCharges Is Nothing Then Return bSuccess
             For Each typCharge As cls_SalesOrderExtraCharge In typSalesOrder.SalesOrderExtraCharges
                 bSuccess = (clsCustomerOrderLine.SaveColumns(Columns_SalesOrderExtraCharge(typCharge), sTable, 0, New Dictionary(Of String, Object) From {{"SalesOrderID", typSalesOrder.ID}}, typConnection) > 0)

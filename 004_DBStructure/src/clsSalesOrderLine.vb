@@ -137,7 +137,7 @@ Public Class clsSalesOrderLine
             For Each typLine As cls_SalesOrderLine In typSalesOrder.SalesOrderLines
                 If typLine.ProductID = 0 Then typLine._IsDeleted = True
                 If typLine._IsDeleted Then
-                    If typLine.ID > 0 Then bResult = typConnection.dbcConnector.ExecTransaction("DELETE FROM SalesOrderLine WHERE ID = " & typLine.ID)
+                    If typLine.ID > 0 Then bResult = typConnection.dbcConnector.ExecTransaction("DELETE FROM SalesOrderLine WHERE ID = @ID", New Hashtable From {{"@ID", typLine.ID}})
                 Else
                     typLine.SalesOrderID = typSalesOrder.ID
                     typLine.SOHQtyOrdered = typLine.QtyOrdered * typLine._UOMConvQty

@@ -45,7 +45,7 @@ Public Class clsSalesOrderLine_Quote
     ''' </summary>
     Public Shared Function SaveSalesOrderLines(ByVal typSalesOrder As cls_SalesOrder, ByVal typConnection As IConnectionVars) As Boolean
         Try
-            If Not typConnection.dbcConnector.ExecTransaction("DELETE FROM SalesOrderLine_Quote WHERE SalesOrderID = " & typSalesOrder.ID) Then Return False
+            If Not typConnection.dbcConnector.ExecTransaction("DELETE FROM SalesOrderLine_Quote WHERE SalesOrderID = @SalesOrderID", New Hashtable From {{"@SalesOrderID", typSalesOrder.ID}}) Then Return False
             If typSalesOrder.SalesOrderLines Is Nothing Then Return True
             For Each typLine As cls_SalesOrderLine In typSalesOrder.SalesOrderLines
                 If typLine.ProductID = 0 Then typLine._IsDeleted = True

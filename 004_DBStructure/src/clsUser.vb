@@ -106,18 +106,24 @@ Public Class clsUser
             typUser = New cls_User
             If searchOption Is Nothing OrElse searchOption.SearchKey = "" Then Return TrueFalseErrorType._False
             Dim sCondition As String = ""
+            Dim htParameters As New Hashtable
             Select Case searchOption.SearchType
                 Case SearchUser_Types.ID
-                    sCondition = " WHERE [ID] = " & CLng(Val(searchOption.SearchKey))
+                    sCondition = " WHERE [ID] = @SearchKey"
+                    htParameters("@SearchKey") = CLng(Val(searchOption.SearchKey))
                 Case SearchUser_Types.Name
-                    sCondition = " WHERE [Name] = " & typConnection.dbcConnector.Str2SQL(searchOption.SearchKey)
+                    sCondition = " WHERE [Name] = @SearchKey"
                 Case SearchUser_Types.Address
-                    sCondition = " WHERE [Address] = " & typConnection.dbcConnector.Str2SQL(searchOption.SearchKey)
+                    sCondition = " WHERE [Address] = @SearchKey"
                 Case Else
-                    sCondition = " WHERE [Username] = " & typConnection.dbcConnector.Str2SQL(searchOption.SearchKey)
+                    sCondition = " WHERE [Username] = @SearchKey"
             End Select
-            If searchOption.ActiveOnly Then sCondition &= " AND [Active] = " & CInt(YesNoType.Yes)
-            Dim dtsData As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_User(typConnection, sCondition))
+            If Not htParameters.ContainsKey("@SearchKey") Then htParameters("@SearchKey") = searchOption.SearchKey
+            If searchOption.ActiveOnly Then
+                sCondition &= " AND [Active] = @Active"
+                htParameters("@Active") = CInt(YesNoType.Yes)
+            End If
+            Dim dtsData As DataSet = GetDataSet(GetSQL_User(typConnection, sCondition), htParameters, typConnection)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsData)
                 Case TrueFalseErrorType._Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
@@ -142,15 +148,19 @@ Public Class clsUser
             typConnection = clsCommonFunctions.InitialiseConnectionVar(chlHandler, chlHandler.DatabaseObject, chlHandler.MultiLingualObject, clsManageParameters)
 
             Dim sCondition As String = ""
+            Dim htParameters As New Hashtable
             Select Case eSearch
                 Case AdvancedTextBox.eSearchField.SearchedByCode
-                    sCondition = " WHERE [Username] = " & typConnection.dbcConnector.Str2SQL(sCode)
+                    sCondition = " WHERE [Username] = @SearchKey"
+                    htParameters("@SearchKey") = If(sCode, "")
                 Case AdvancedTextBox.eSearchField.SearchedByDescription
-                    sCondition = " WHERE [Name] = " & typConnection.dbcConnector.Str2SQL(sDescription)
+                    sCondition = " WHERE [Name] = @SearchKey"
+                    htParameters("@SearchKey") = If(sDescription, "")
                 Case Else
-                    sCondition = " WHERE [ID] = " & lID
+                    sCondition = " WHERE [ID] = @SearchKey"
+                    htParameters("@SearchKey") = lID
             End Select
-            Dim dsData As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_User(typConnection, sCondition))
+            Dim dsData As DataSet = GetDataSet(GetSQL_User(typConnection, sCondition), htParameters, typConnection)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dsData)
                 Case TrueFalseErrorType._Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
@@ -167,6 +177,30 @@ Public Class clsUser
             chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
         Return False
+    End Function
+
+    ' The rows of a SELECT that takes user-typed values as the parameters of htParameters, on a
+    ' connection of its own (GetDataSet takes none); an error is thrown to the caller.
+    Private Shared Function GetDataSet(ByVal sSQL As String, ByVal htParameters As Hashtable, ByVal typConnection As IConnectionVars) As DataSet
+        Dim dtsReturn As New DataSet
+        Using cnnConnection As System.Data.Common.DbConnection = typConnection.dbcConnector.GetNewConnection()
+            If cnnConnection.State <> ConnectionState.Open Then cnnConnection.Open()
+            Using cmdCommand As System.Data.Common.DbCommand = cnnConnection.CreateCommand()
+                cmdCommand.CommandText = sSQL
+                For Each dicEntry As DictionaryEntry In htParameters
+                    Dim prmParameter As System.Data.Common.DbParameter = cmdCommand.CreateParameter()
+                    prmParameter.ParameterName = CStr(dicEntry.Key)
+                    prmParameter.Value = If(dicEntry.Value, DBNull.Value)
+                    cmdCommand.Parameters.Add(prmParameter)
+                Next
+                Dim dtbTable As New DataTable("Table")
+                Using rdrReader As System.Data.Common.DbDataReader = cmdCommand.ExecuteReader()
+                    dtbTable.Load(rdrReader)
+                End Using
+                dtsReturn.Tables.Add(dtbTable)
+            End Using
+        End Using
+        Return dtsReturn
     End Function
 
 End Class
