@@ -10,7 +10,7 @@ Namespace DevExpress.XtraBars
         Public Property Tag As Object
         Public Property Enabled As Boolean = True
         Public Property Visibility As BarItemVisibility = BarItemVisibility.Always
-        Public Event ItemClick As ItemClickEventHandler
+        Friend Event ItemClick As ItemClickEventHandler
         ''' <summary>Raises ItemClick as a click on the item does.</summary>
         Public Sub PerformClick()
             RaiseEvent ItemClick(Me, New ItemClickEventArgs(Me, Nothing))

@@ -49,22 +49,10 @@ Namespace DevExpress.XtraEditors
         Panel2 = 2
     End Enum
 
-    Public Enum SplitFixedPanel
+    Friend Enum SplitFixedPanel
         None = 0
         Panel1 = 1
         Panel2 = 2
-    End Enum
-
-    Public Enum SplitPanelVisibility
-        Both = 0
-        Panel1 = 1
-        Panel2 = 2
-    End Enum
-
-    Public Enum BaseButtonPaintStyle
-        [Default] = 0
-        Standard = 1
-        Light = 2
     End Enum
 
     Friend Module EditHelper
@@ -119,9 +107,9 @@ Namespace DevExpress.XtraEditors
         Private _applying As Boolean
         Private _errorText As String = ""
         Private Shared _errors As ErrorProvider
-        Public Event EditValueChanged As EventHandler
-        Public Event EditValueChanging As ChangingEventHandler
-        Public Event CustomDisplayText As CustomDisplayTextEventHandler
+        Friend Event EditValueChanged As EventHandler
+        Friend Event EditValueChanging As ChangingEventHandler
+        Friend Event CustomDisplayText As CustomDisplayTextEventHandler
 
         Public Sub New()
             _props = CreateRepositoryItem()
@@ -145,13 +133,12 @@ Namespace DevExpress.XtraEditors
             End Get
         End Property
 
-        Public Property EnterMoveNextControl As Boolean
+        Friend Property EnterMoveNextControl As Boolean
         Public Property IsModified As Boolean
         Public ReadOnly Property LookAndFeel As New DevExpress.LookAndFeel.UserLookAndFeel
-        Public Property StyleController As Object
+        Friend Property StyleController As Object
         Public Property ToolTip As String = ""
-        Public Property SuperTip As Object
-        Public Property AllowHtmlTextInToolTip As DefaultBoolean
+        Friend Property SuperTip As Object
 
         Public Overridable Property EditValue As Object
             Get
@@ -162,10 +149,8 @@ Namespace DevExpress.XtraEditors
             End Set
         End Property
 
-        Public ReadOnly Property OldEditValue As Object
-
         ''' <summary>Stores the value, shows it as text and raises EditValueChanging/EditValueChanged.</summary>
-        Protected Sub SetEditValueCore(ByVal value As Object, ByVal bUpdateText As Boolean)
+        Friend Sub SetEditValueCore(ByVal value As Object, ByVal bUpdateText As Boolean)
             If SameValue(_editValue, value) Then
                 If bUpdateText Then UpdateDisplayText()
                 Exit Sub
@@ -176,7 +161,6 @@ Namespace DevExpress.XtraEditors
                 UpdateDisplayText()
                 Exit Sub
             End If
-            _OldEditValue = _editValue
             _editValue = e.NewValue
             If bUpdateText Then UpdateDisplayText()
             OnEditValueChanged()
@@ -216,7 +200,7 @@ Namespace DevExpress.XtraEditors
             Return sText
         End Function
 
-        Protected Sub UpdateDisplayText()
+        Friend Sub UpdateDisplayText()
             _settingText += 1
             Try
                 MyBase.Text = GetDisplayText(_editValue)
@@ -280,7 +264,7 @@ Namespace DevExpress.XtraEditors
         End Sub
 
         ''' <summary>Makes the text read-only (as the text editor styles do) without making the editor read-only.</summary>
-        Protected Sub SetTextReadOnly(ByVal bReadOnly As Boolean)
+        Friend Sub SetTextReadOnly(ByVal bReadOnly As Boolean)
             Dim bWas = _applying
             _applying = True
             Try
@@ -290,7 +274,7 @@ Namespace DevExpress.XtraEditors
             End Try
         End Sub
 
-        Public Overridable Function DoValidate() As Boolean
+        Friend Overridable Function DoValidate() As Boolean
             Dim e As New CancelEventArgs
             OnValidating(e)
             If e.Cancel Then Return False
@@ -300,11 +284,6 @@ Namespace DevExpress.XtraEditors
 
         Public Overridable Sub Reset()
             EditValue = Nothing
-        End Sub
-
-        Public Sub SendKey(ByVal e As KeyPressEventArgs)
-            OnKeyPress(e)
-            If Not e.Handled Then SelectedText = e.KeyChar
         End Sub
 
         ''' <summary>An error shown beside the editor (cleared with "").</summary>
@@ -318,7 +297,6 @@ Namespace DevExpress.XtraEditors
                 _errors.SetError(Me, _errorText)
             End Set
         End Property
-        Public Property ErrorIcon As Image
 
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
             _props.BeginUpdate()
@@ -330,7 +308,7 @@ Namespace DevExpress.XtraEditors
 
     ''' <summary>The buttons of a ButtonEdit. Mono does not paint controls inside a TextBox, so the strip stands
     ''' over the editor's right end as a sibling in the editor's parent (inside it only in table and flow layouts).</summary>
-    Public Class EditButtonStrip
+    Friend Class EditButtonStrip
         Inherits FlowLayoutPanel
         Public Sub New()
             AutoSize = False
@@ -347,8 +325,8 @@ Namespace DevExpress.XtraEditors
         Inherits TextEdit
         Private ReadOnly _buttonHost As New EditButtonStrip
         Private _buildingButtons As Boolean
-        Public Event ButtonClick As ButtonPressedEventHandler
-        Public Event ButtonPressed As ButtonPressedEventHandler
+        Friend Event ButtonClick As ButtonPressedEventHandler
+        Friend Event ButtonPressed As ButtonPressedEventHandler
 
         Public Sub New()
             MyBase.New()
@@ -476,7 +454,7 @@ Namespace DevExpress.XtraEditors
             PerformButtonClick(btn)
         End Sub
 
-        Protected Overridable Sub PerformButtonClick(ByVal btn As EditorButton)
+        Friend Overridable Sub PerformButtonClick(ByVal btn As EditorButton)
             If btn Is Nothing OrElse Not Enabled Then Exit Sub
             RaiseEvent ButtonPressed(Me, New ButtonPressedEventArgs(btn))
             RaiseEvent ButtonClick(Me, New ButtonPressedEventArgs(btn))
@@ -493,10 +471,7 @@ Namespace DevExpress.XtraEditors
         Inherits ButtonEdit
         Private _dropDown As ToolStripDropDown
         Private _popupControl As Control
-        Public Event QueryPopUp As CancelEventHandler
         Public Event Popup As EventHandler
-        Public Event QueryCloseUp As CancelEventHandler
-        Public Event CloseUp As EventHandler
         Public Event Closed As ClosedEventHandler
 
         Protected Overrides Function CreateRepositoryItem() As RepositoryItem
@@ -509,7 +484,7 @@ Namespace DevExpress.XtraEditors
             End Get
         End Property
 
-        Public ReadOnly Property IsPopupOpen As Boolean
+        Friend ReadOnly Property IsPopupOpen As Boolean
             Get
                 Return _dropDown IsNot Nothing AndAlso _dropDown.Visible
             End Get
@@ -524,18 +499,14 @@ Namespace DevExpress.XtraEditors
         Protected Overridable Sub AcceptPopupValue(ByVal ctl As Control)
         End Sub
 
-        Public Overridable Sub ShowPopup()
+        Friend Overridable Sub ShowPopup()
             If Properties.ReadOnly OrElse Not Enabled OrElse IsPopupOpen Then Exit Sub
-            Dim e As New CancelEventArgs
-            RaiseEvent QueryPopUp(Me, e)
-            If e.Cancel Then Exit Sub
             _popupControl = CreatePopupControl()
             If _popupControl Is Nothing Then Exit Sub
             _dropDown = New ToolStripDropDown With {.Padding = New Padding(0), .AutoClose = True}
             Dim host As New ToolStripControlHost(_popupControl) With {.Margin = New Padding(0), .Padding = New Padding(0), .AutoSize = False, .Size = _popupControl.Size}
             _dropDown.Items.Add(host)
             AddHandler _dropDown.Closed, Sub(s, ev)
-                                             RaiseEvent CloseUp(Me, EventArgs.Empty)
                                              RaiseEvent Closed(Me, New ClosedEventArgs With {.CloseMode = PopupCloseMode.Normal})
                                          End Sub
             _dropDown.Show(Me, New Point(0, Height))
@@ -544,17 +515,14 @@ Namespace DevExpress.XtraEditors
         End Sub
 
         ''' <summary>Closes the drop-down and takes its choice.</summary>
-        Public Overridable Sub ClosePopup()
+        Friend Overridable Sub ClosePopup()
             If Not IsPopupOpen Then Exit Sub
-            Dim e As New CancelEventArgs
-            RaiseEvent QueryCloseUp(Me, e)
-            If e.Cancel Then Exit Sub
             AcceptPopupValue(_popupControl)
             _dropDown.Close()
             Focus()
         End Sub
 
-        Public Overridable Sub CancelPopup()
+        Friend Overridable Sub CancelPopup()
             If IsPopupOpen Then _dropDown.Close()
         End Sub
 
@@ -581,8 +549,7 @@ Namespace DevExpress.XtraEditors
     Public Class ComboBoxEdit
         Inherits PopupBaseEdit
         Private _selectedIndex As Integer = -1
-        Public Event SelectedIndexChanged As EventHandler
-        Public Event SelectedValueChanged As EventHandler
+        Friend Event SelectedIndexChanged As EventHandler
 
         Protected Overrides Function CreateRepositoryItem() As RepositoryItem
             Return New RepositoryItemComboBox
@@ -619,7 +586,6 @@ Namespace DevExpress.XtraEditors
             MyBase.OnEditValueChanged()
             If iOld <> _selectedIndex Then
                 RaiseEvent SelectedIndexChanged(Me, EventArgs.Empty)
-                RaiseEvent SelectedValueChanged(Me, EventArgs.Empty)
                 Properties.RaiseSelectedIndexChanged(Me)
             End If
         End Sub
@@ -866,7 +832,7 @@ Namespace DevExpress.XtraEditors
             Return New RepositoryItemLookUpEdit
         End Function
 
-        Protected ReadOnly Property LookUpProperties As RepositoryItemLookUpEditBase
+        Friend ReadOnly Property LookUpProperties As RepositoryItemLookUpEditBase
             Get
                 Return CType(PropertiesBase, RepositoryItemLookUpEditBase)
             End Get
@@ -890,7 +856,7 @@ Namespace DevExpress.XtraEditors
             MyBase.OnLeave(e)
         End Sub
 
-        Public Property ItemIndex As Integer
+        Friend Property ItemIndex As Integer
             Get
                 Return LookUpProperties.GetDataSourceRowIndex(LookUpProperties.ValueMember, EditValue)
             End Get
@@ -898,17 +864,6 @@ Namespace DevExpress.XtraEditors
                 EditValue = LookUpProperties.GetDataSourceValue(LookUpProperties.ValueMember, value)
             End Set
         End Property
-
-        Public Function GetColumnValue(ByVal sFieldName As String) As Object
-            Return LookUpProperties.GetDataSourceValue(sFieldName, ItemIndex)
-        End Function
-
-        Public Function GetSelectedDataRow() As Object
-            Dim rows = LookUpProperties.GetRows()
-            Dim i = ItemIndex
-            If i < 0 OrElse i >= rows.Count Then Return Nothing
-            Return rows(i)
-        End Function
 
         Protected Overrides Function CreatePopupControl() As Control
             Dim lst As New ListBox With {.IntegralHeight = False, .BorderStyle = BorderStyle.None, .Font = Font}
@@ -960,7 +915,7 @@ Namespace DevExpress.XtraEditors
         End Function
 
         ''' <summary>Checks the items whose values the text names and shows their descriptions.</summary>
-        Public Sub SetEditValue(ByVal value As Object)
+        Friend Sub SetEditValue(ByVal value As Object)
             Properties.SyncItemsFromDataSource()
             Dim parts = If(value Is Nothing OrElse IsDBNull(value), New String() {}, Convert.ToString(value).Split(Properties.SeparatorChar).Select(Function(s) s.Trim()).Where(Function(s) s <> "").ToArray())
             For Each it In Properties.Items
@@ -969,7 +924,7 @@ Namespace DevExpress.XtraEditors
             RefreshEditValue()
         End Sub
 
-        Public Sub RefreshEditValue()
+        Friend Sub RefreshEditValue()
             Dim sVal = String.Join(Sep(), Properties.Items.Where(Function(i) i.Checked).Select(Function(i) Convert.ToString(i.Value)))
             MyBase.EditValue = sVal
         End Sub
@@ -991,7 +946,7 @@ Namespace DevExpress.XtraEditors
             Return EditValue
         End Function
 
-        Public Sub CheckAll()
+        Friend Sub CheckAll()
             Properties.SyncItemsFromDataSource()
             For Each it In Properties.Items
                 If it.Enabled Then it.Checked = True
@@ -999,7 +954,7 @@ Namespace DevExpress.XtraEditors
             RefreshEditValue()
         End Sub
 
-        Public Sub UnCheckAll()
+        Friend Sub UnCheckAll()
             For Each it In Properties.Items
                 it.Checked = False
             Next
@@ -1068,8 +1023,8 @@ Namespace DevExpress.XtraEditors
 
         Private ReadOnly _props As RepositoryItemCheckEdit
         Private _applying As Boolean
-        Public Event EditValueChanged As EventHandler
-        Public Event EditValueChanging As ChangingEventHandler
+        Friend Event EditValueChanged As EventHandler
+        Friend Event EditValueChanging As ChangingEventHandler
 
         Public Sub New()
             _props = CreateRepositoryItem()
@@ -1088,8 +1043,8 @@ Namespace DevExpress.XtraEditors
         End Property
 
         Public ReadOnly Property LookAndFeel As New DevExpress.LookAndFeel.UserLookAndFeel
-        Public Property StyleController As Object
-        Public Property EnterMoveNextControl As Boolean
+        Friend Property StyleController As Object
+        Friend Property EnterMoveNextControl As Boolean
         Public Property ToolTip As String = ""
 
         Public Property [ReadOnly] As Boolean
@@ -1233,7 +1188,7 @@ Namespace DevExpress.XtraEditors
             If Focused AndAlso ShowFocusCues Then ControlPaint.DrawFocusRectangle(e.Graphics, rText)
         End Sub
 
-        Public Function DoValidate() As Boolean
+        Friend Function DoValidate() As Boolean
             Return True
         End Function
 
@@ -1275,15 +1230,13 @@ Namespace DevExpress.XtraEditors
             End Get
         End Property
 
-        Public Shadows ReadOnly Property CheckedItems As CheckedItemCollection
+        Friend Shadows ReadOnly Property CheckedItems As CheckedItemCollection
             Get
                 Return New CheckedItemCollection(_items.Where(Function(i) i.Checked).Cast(Of Object))
             End Get
         End Property
 
         Public Shadows Property ValueMember As String = ""
-        Public Property DisplayMember2 As String = ""
-        Public Property CheckMember As String = ""
 
         Private Sub SyncList()
             _syncing = True
@@ -1308,21 +1261,15 @@ Namespace DevExpress.XtraEditors
             _items(iIndex).Checked = bChecked
             MyBase.SetItemChecked(iIndex, bChecked)
         End Sub
-        Public Shadows Function GetItemChecked(ByVal iIndex As Integer) As Boolean
+        Friend Shadows Function GetItemChecked(ByVal iIndex As Integer) As Boolean
             Return _items(iIndex).Checked
         End Function
-        Public Function GetItemValue(ByVal iIndex As Integer) As Object
-            Return _items(iIndex).Value
-        End Function
-        Public Shadows Function GetItemText(ByVal iIndex As Integer) As String
-            Return _items(iIndex).ToString()
-        End Function
-        Public Sub CheckAll()
+        Friend Sub CheckAll()
             For i = 0 To _items.Count - 1
                 SetItemChecked(i, True)
             Next
         End Sub
-        Public Sub UnCheckAll()
+        Friend Sub UnCheckAll()
             For i = 0 To _items.Count - 1
                 SetItemChecked(i, False)
             Next
@@ -1351,22 +1298,17 @@ Namespace DevExpress.XtraEditors
                 Return _appearance
             End Get
         End Property
-        Public ReadOnly Property AppearanceDisabled As New AppearanceObject
-        Public ReadOnly Property AppearanceHovered As New AppearanceObject
-        Public ReadOnly Property AppearancePressed As New AppearanceObject
+        Friend ReadOnly Property AppearanceDisabled As New AppearanceObject
+        Friend ReadOnly Property AppearanceHovered As New AppearanceObject
+        Friend ReadOnly Property AppearancePressed As New AppearanceObject
         Public ReadOnly Property ImageOptions As ImageOptions
             Get
                 Return _imageOptions
             End Get
         End Property
         Public ReadOnly Property LookAndFeel As New DevExpress.LookAndFeel.UserLookAndFeel
-        Public Property AllowHtmlString As Boolean
-        Public Property LineVisible As Boolean
-        Public Property LineLocation As Integer
-        Public Property LineOrientation As Integer
-        Public Property ShowLineShadow As Boolean
         Public Property ToolTip As String = ""
-        Public Property StyleController As Object
+        Friend Property StyleController As Object
 
         Public Property ImageAlignToText As ImageAlignToText
             Get
@@ -1436,21 +1378,18 @@ Namespace DevExpress.XtraEditors
                 Return _appearance
             End Get
         End Property
-        Public ReadOnly Property AppearanceDisabled As New AppearanceObject
-        Public ReadOnly Property AppearanceHovered As New AppearanceObject
-        Public ReadOnly Property AppearancePressed As New AppearanceObject
+        Friend ReadOnly Property AppearanceDisabled As New AppearanceObject
+        Friend ReadOnly Property AppearanceHovered As New AppearanceObject
+        Friend ReadOnly Property AppearancePressed As New AppearanceObject
         Public ReadOnly Property ImageOptions As ImageOptions
             Get
                 Return _imageOptions
             End Get
         End Property
         Public ReadOnly Property LookAndFeel As New DevExpress.LookAndFeel.UserLookAndFeel
-        Public Property PaintStyle As BaseButtonPaintStyle
-        Public Property ButtonStyle As BorderStyles
-        Public Property AllowFocus As Boolean = True
-        Public Property AllowGlyphSkinning As DefaultBoolean
+        Friend Property AllowFocus As Boolean = True
         Public Property ToolTip As String = ""
-        Public Property StyleController As Object
+        Friend Property StyleController As Object
         Public Property ImageLocation As ImageLocation
             Get
                 Return _imageOptions.Location
@@ -1478,17 +1417,6 @@ Namespace DevExpress.XtraEditors
             End Get
         End Property
         Public ReadOnly Property LookAndFeel As New DevExpress.LookAndFeel.UserLookAndFeel
-        Public Property ContentImage As Image
-            Get
-                Return BackgroundImage
-            End Get
-            Set(value As Image)
-                BackgroundImage = value
-            End Set
-        End Property
-        Public Property ContentImageAlignment As ContentAlignment
-        Public Property AllowTouchScroll As Boolean
-        Public Property FireScrollEventOnMouseWheel As Boolean
         Public Shadows Property BorderStyle As BorderStyles
             Get
                 Return _border
@@ -1525,14 +1453,8 @@ Namespace DevExpress.XtraEditors
                 Return _appearance
             End Get
         End Property
-        Public ReadOnly Property AppearanceCaption As AppearanceObject
-            Get
-                Return _appearanceCaption
-            End Get
-        End Property
         Public ReadOnly Property LookAndFeel As New DevExpress.LookAndFeel.UserLookAndFeel
         Public Property GroupStyle As GroupStyle
-        Public Property CaptionLocation As Locations
         Public Property BorderStyle As BorderStyles
         Public Property ShowCaption As Boolean
             Get
@@ -1571,29 +1493,7 @@ Namespace DevExpress.XtraEditors
             End Get
         End Property
         Public ReadOnly Property LookAndFeel As New DevExpress.LookAndFeel.UserLookAndFeel
-        Public ReadOnly Property IconOptions As New FormIconOptions(Me)
-        Public Property AllowFormSkin As Boolean = True
-        Public Property FormBorderEffect As Integer
-        Public Property ShowMdiChildCaptionInParentTitle As Boolean
-        Public Property HtmlText As String
-    End Class
-
-    Public Class FormIconOptions
-        Private ReadOnly _form As Form
-        Public Sub New(ByVal frm As Form)
-            _form = frm
-        End Sub
-        Public Property Icon As Icon
-            Get
-                Return _form.Icon
-            End Get
-            Set(value As Icon)
-                _form.Icon = value
-            End Set
-        End Property
-        Public Property Image As Image
-        Public Property ShowIcon As Boolean = True
-        Public Property SvgImage As Object
+        Friend Property HtmlText As String
     End Class
 
     ''' <summary>A progress bar; Position is its value, Properties its range and step.</summary>
@@ -1601,8 +1501,7 @@ Namespace DevExpress.XtraEditors
         Inherits ProgressBar
         Implements ISupportInitialize
         Private ReadOnly _props As New RepositoryItemProgressBar
-        Public Event EditValueChanged As EventHandler
-        Public Event PositionChanged As EventHandler
+        Friend Event EditValueChanged As EventHandler
 
         Public Sub New()
             _props.OwnerEdit = Me
@@ -1626,7 +1525,6 @@ Namespace DevExpress.XtraEditors
                 value = Math.Max(Minimum, Math.Min(Maximum, value))
                 If value = Me.Value Then Exit Property
                 Me.Value = value
-                RaiseEvent PositionChanged(Me, EventArgs.Empty)
                 RaiseEvent EditValueChanged(Me, EventArgs.Empty)
             End Set
         End Property
@@ -1651,7 +1549,7 @@ Namespace DevExpress.XtraEditors
         Inherits PictureBox
         Implements ISupportInitialize
         Private ReadOnly _props As New RepositoryItemPictureEdit
-        Public Event EditValueChanged As EventHandler
+        Friend Event EditValueChanged As EventHandler
 
         Public Sub New()
             _props.OwnerEdit = Me
@@ -1703,8 +1601,6 @@ Namespace DevExpress.XtraEditors
         Private _collapsed As Boolean
         Private _border As BorderStyles
         Private _fixed As SplitFixedPanel = SplitFixedPanel.Panel1
-        Public Event SplitterPositionChanged As EventHandler
-        Public Event SplitGroupPanelCollapsed As EventHandler
 
         Public Sub New()
             Orientation = Orientation.Vertical
@@ -1714,8 +1610,6 @@ Namespace DevExpress.XtraEditors
         Public ReadOnly Property Appearance As New AppearanceObject
         Public ReadOnly Property LookAndFeel As New DevExpress.LookAndFeel.UserLookAndFeel
         Public Property ShowCaption As Boolean
-        Public Property ShowSplitGlyph As DefaultBoolean
-        Public Property AlwaysScrollActiveControlIntoView As Boolean
 
         Public Property Horizontal As Boolean
             Get
@@ -1754,11 +1648,7 @@ Namespace DevExpress.XtraEditors
             ApplyPosition()
         End Sub
 
-        Private Sub Me_SplitterMoved(sender As Object, e As SplitterEventArgs) Handles Me.SplitterMoved
-            RaiseEvent SplitterPositionChanged(Me, EventArgs.Empty)
-        End Sub
-
-        Public Shadows Property FixedPanel As SplitFixedPanel
+        Friend Shadows Property FixedPanel As SplitFixedPanel
             Get
                 Return _fixed
             End Get
@@ -1795,7 +1685,6 @@ Namespace DevExpress.XtraEditors
             Set(value As Boolean)
                 _collapsed = value
                 ApplyCollapse()
-                RaiseEvent SplitGroupPanelCollapsed(Me, EventArgs.Empty)
             End Set
         End Property
 
@@ -1807,16 +1696,6 @@ Namespace DevExpress.XtraEditors
             Panel1Collapsed = _collapsed AndAlso _collapsePanel = SplitCollapsePanel.Panel1
             Panel2Collapsed = _collapsed AndAlso _collapsePanel = SplitCollapsePanel.Panel2
         End Sub
-
-        Public Property PanelVisibility As SplitPanelVisibility
-            Get
-                Return If(Panel1Collapsed, SplitPanelVisibility.Panel2, If(Panel2Collapsed, SplitPanelVisibility.Panel1, SplitPanelVisibility.Both))
-            End Get
-            Set(value As SplitPanelVisibility)
-                Panel1Collapsed = (value = SplitPanelVisibility.Panel2)
-                Panel2Collapsed = (value = SplitPanelVisibility.Panel1)
-            End Set
-        End Property
 
         Public Shadows Sub BeginInit() Implements ISupportInitialize.BeginInit
         End Sub
@@ -1860,7 +1739,7 @@ Namespace DevExpress.XtraEditors.DXErrorProvider
         Public Sub New(ByVal container As ContainerControl)
             MyBase.New(container)
         End Sub
-        Public Overloads Sub SetError(ByVal ctl As Control, ByVal sText As String, ByVal eType As ErrorType)
+        Friend Overloads Sub SetError(ByVal ctl As Control, ByVal sText As String, ByVal eType As ErrorType)
             MyBase.SetError(ctl, sText)
         End Sub
     End Class

@@ -14,9 +14,7 @@ Namespace DevExpress.Pdf
             Me.Settings = settings
         End Sub
         Public Property Settings As New Printing.PrinterSettings
-        Public Property PageNumbers As Integer()
         Public Property Scale As Single = 100
-        Public Property EnableLegacyPrinting As Boolean
     End Class
 
     Public Class PdfPage
@@ -145,15 +143,7 @@ Namespace DevExpress.XtraRichEdit
     ''' <summary>A rich text editor over a RichTextBox: RTF and plain text documents.</summary>
     Public Class RichEditControl
         Inherits RichTextBox
-        Public Property RtfText As String
-            Get
-                Return Rtf
-            End Get
-            Set(value As String)
-                Rtf = value
-            End Set
-        End Property
-        Public Property HtmlText As String
+        Friend Property HtmlText As String
             Get
                 Return Net.WebUtility.HtmlEncode(Text)
             End Get
@@ -161,12 +151,7 @@ Namespace DevExpress.XtraRichEdit
                 Text = System.Text.RegularExpressions.Regex.Replace(If(value, ""), "<[^>]+>", "")
             End Set
         End Property
-        Public Property ActiveViewType As Integer
-        Public ReadOnly Property Modified2 As Boolean
-            Get
-                Return Modified
-            End Get
-        End Property
+        Friend Property ActiveViewType As Integer
 
         Public Sub SaveDocument(ByVal stream As IO.Stream, ByVal eFormat As DocumentFormat)
             If eFormat = DocumentFormat.PlainText Then
@@ -194,9 +179,6 @@ Namespace DevExpress.XtraRichEdit
         End Sub
         Public Sub LoadDocument(ByVal sPath As String)
             LoadDocument(sPath, If(sPath.EndsWith(".txt", StringComparison.OrdinalIgnoreCase), DocumentFormat.PlainText, DocumentFormat.Rtf))
-        End Sub
-        Public Sub CreateNewDocument()
-            Clear()
         End Sub
     End Class
 
@@ -258,8 +240,8 @@ Namespace DevExpress.XtraScheduler
         Public Property Description As String = ""
         Public Property Location As String = ""
         Public Property AllDay As Boolean
-        Public Property LabelKey As Object
-        Public Property StatusKey As Object
+        Friend Property LabelKey As Object
+        Friend Property StatusKey As Object
         Public Property ResourceId As Object
         Public Property PercentComplete As Integer
         Public ReadOnly Property CustomFields As New CustomFieldCollection
@@ -331,8 +313,6 @@ Namespace DevExpress.XtraScheduler
         Public Property Location As String = ""
         Public Property ResourceId As String = ""
         Public Property AppointmentId As String = ""
-        Public Property RecurrenceInfo As String = ""
-        Public Property ReminderInfo As String = ""
         Public Property TimeZoneId As String = ""
     End Class
 
@@ -349,7 +329,6 @@ Namespace DevExpress.XtraScheduler
         Public Property DataSource As Object
         Public Property DataMember As String = ""
         Public Property CommitIdToDataSource As Boolean = True
-        Public Property AutoReload As Boolean = True
         Public ReadOnly Property Mappings As New AppointmentMappingInfo
         Public ReadOnly Property CustomFieldMappings As New AppointmentCustomFieldMappingCollection
         Public ReadOnly Property Labels As New AppointmentLabelCollection
@@ -458,27 +437,12 @@ Namespace DevExpress.XtraScheduler
         Public Sub AddHoliday(ByVal dtDate As DateTime, ByVal sName As String)
             MyBase.Add(New Holiday(dtDate, sName))
         End Sub
-        Public Function IsHoliday(ByVal dtDate As DateTime) As Boolean
-            Return Me.OfType(Of Holiday).Any(Function(h) h.Date.Date = dtDate.Date)
-        End Function
-        Public Function IsWorkDay(ByVal dtDate As DateTime) As Boolean
-            If IsHoliday(dtDate) Then Return False
-            Dim flag = CType(1 << CInt(dtDate.DayOfWeek), WeekDays)
-            Return Me.OfType(Of WeekDays).Any(Function(w) (w And flag) = flag)
-        End Function
     End Class
 
     Public Class SchedulerOptionsCustomization
         Public Property AllowAppointmentResize As UsedAppointmentType = UsedAppointmentType.All
         Public Property AllowAppointmentEdit As UsedAppointmentType = UsedAppointmentType.All
         Public Property AllowInplaceEditor As UsedAppointmentType = UsedAppointmentType.All
-        Public Property AllowAppointmentDrag As UsedAppointmentType = UsedAppointmentType.All
-        Public Property AllowAppointmentDragBetweenResources As UsedAppointmentType = UsedAppointmentType.All
-        Public Property AllowAppointmentCreate As UsedAppointmentType = UsedAppointmentType.All
-        Public Property AllowAppointmentDelete As UsedAppointmentType = UsedAppointmentType.All
-        Public Property AllowAppointmentCopy As UsedAppointmentType = UsedAppointmentType.All
-        Public Property AllowAppointmentMultiSelect As Boolean = True
-        Public Property AllowDisplayAppointmentForm As Integer
     End Class
 
     Public Class SchedulerOptionsBehavior
@@ -509,7 +473,6 @@ Namespace DevExpress.XtraScheduler
         Public ReadOnly Property AppointmentDisplayOptions As New AppointmentDisplayOptions
         Public Property ResourcesPerPage As Integer
         Public Property Enabled As Boolean = True
-        Public Property ShowMoreButtons As Boolean = True
         Public Sub LayoutChanged()
         End Sub
     End Class
@@ -517,9 +480,7 @@ Namespace DevExpress.XtraScheduler
     Public Class DayView
         Inherits SchedulerViewBase
         Public ReadOnly Property TimeRulers As New List(Of TimeRuler) From {New TimeRuler}
-        Public Property ShowWorkTimeOnly As Boolean
         Public Property ShowAllDayArea As Boolean = True
-        Public Property DayCount As Integer = 1
     End Class
 
     ''' <summary>The scheduler view (appointments are not drawn: see the file's top).</summary>
@@ -532,20 +493,8 @@ Namespace DevExpress.XtraScheduler
             BackColor = SystemColors.Window
         End Sub
         Public Property Storage As SchedulerStorage
-        Public Property DataStorage As SchedulerStorage
-            Get
-                Return Storage
-            End Get
-            Set(value As SchedulerStorage)
-                Storage = value
-            End Set
-        End Property
         Public ReadOnly Property OptionsCustomization As New SchedulerOptionsCustomization
         Public ReadOnly Property DayView As New DayView
-        Public ReadOnly Property WorkWeekView As New DayView
-        Public ReadOnly Property WeekView As New SchedulerViewBase
-        Public ReadOnly Property MonthView As New SchedulerViewBase
-        Public ReadOnly Property TimelineView As New SchedulerViewBase
         Public ReadOnly Property GanttView As New SchedulerViewBase
         Public ReadOnly Property ActiveView As SchedulerViewBase
             Get
@@ -558,8 +507,7 @@ Namespace DevExpress.XtraScheduler
         Public ReadOnly Property OptionsView As New SchedulerOptionsView
         Public ReadOnly Property Views As New SchedulerViewRepository
         Public Property Start As DateTime = DateTime.Today
-        Public Property ActiveViewType As Integer
-        Public Property GroupType As Integer
+        Friend Property ActiveViewType As Integer
         Public Sub BeginUpdate()
             SuspendLayout()
         End Sub
@@ -567,9 +515,6 @@ Namespace DevExpress.XtraScheduler
             ResumeLayout()
         End Sub
         Public Sub RefreshData()
-        End Sub
-        Public Sub GoToDate(ByVal dtDate As DateTime)
-            Start = dtDate
         End Sub
         Public Shadows Function GetService(ByVal serviceType As Type) As Object
             Return _services.GetService(serviceType)
@@ -648,7 +593,7 @@ Namespace DevExpress.DataAccess.ConnectionParameters
         End Function
     End Class
 
-    Public Class CustomStringConnectionParameters
+    Friend Class CustomStringConnectionParameters
         Inherits DataConnectionParametersBase
         Public Sub New()
         End Sub
@@ -716,9 +661,8 @@ Namespace DevExpress.DataAccess.Sql
         Private _conn As Common.DbConnection
         Public Property Name As String = ""
         Public Property ConnectionString As String = ""
-        Public Property ProviderName As String = "System.Data.SqlClient"
+        Friend Property ProviderName As String = "System.Data.SqlClient"
         Public Property ConnectionParameters As DevExpress.DataAccess.ConnectionParameters.DataConnectionParametersBase
-        Public Property StoreConnectionNameOnly As Boolean
         Public ReadOnly Property IsConnected As Boolean
             Get
                 Return _conn IsNot Nothing AndAlso _conn.State = ConnectionState.Open
@@ -750,7 +694,7 @@ Namespace DevExpress.DataAccess.Sql
         Public Sub New(ByVal sConnectionName As String, ByVal oParameters As DevExpress.DataAccess.ConnectionParameters.DataConnectionParametersBase)
             ConnectionName = sConnectionName : ConnectionParameters = oParameters
         End Sub
-        Public ReadOnly Property ConnectionName As String
+        Friend ReadOnly Property ConnectionName As String
         Public Property ConnectionParameters As DevExpress.DataAccess.ConnectionParameters.DataConnectionParametersBase
     End Class
     Public Delegate Sub ConfigureDataConnectionEventHandler(ByVal sender As Object, ByVal e As ConfigureDataConnectionEventArgs)
@@ -770,7 +714,7 @@ Namespace DevExpress.DataAccess.Sql
             Connection.ConnectionParameters = oParameters
         End Sub
         Public Property Name As String = ""
-        Public Property ConnectionName As String
+        Friend Property ConnectionName As String
             Get
                 Return Connection.Name
             End Get

@@ -61,9 +61,8 @@ Namespace DevExpress.XtraGrid
         Inherits UserControl
         Implements ISupportInitialize
 
-        Public Const InvalidRowHandle As Integer = Integer.MinValue
-        Public Const NewItemRowHandle As Integer = Integer.MinValue + 1
-        Public Const AutoFilterRowHandle As Integer = Integer.MinValue + 2
+        Friend Const InvalidRowHandle As Integer = Integer.MinValue
+        Friend Const NewItemRowHandle As Integer = Integer.MinValue + 1
 
         Friend ReadOnly Grid As New InnerGrid
         Private _dataSource As Object
@@ -153,11 +152,6 @@ Namespace DevExpress.XtraGrid
                 Return _mainView
             End Get
         End Property
-        Public ReadOnly Property FocusedView As BaseView
-            Get
-                Return _mainView
-            End Get
-        End Property
         Public ReadOnly Property ViewCollection As ViewRepositoryCollection
             Get
                 Return _views
@@ -174,10 +168,6 @@ Namespace DevExpress.XtraGrid
             End Get
         End Property
         Public ReadOnly Property LookAndFeel As New DevExpress.LookAndFeel.UserLookAndFeel
-        Public ReadOnly Property LevelTree As New GridLevelNode
-        Public Property UseEmbeddedNavigator As Boolean
-        Public Property ShowOnlyPredefinedDetails As Boolean
-        Public Property ExternalRepository As Object
 
         ''' <summary>The rows of the data source as the grid lists them.</summary>
         Friend Function GetList() As IList
@@ -242,8 +232,6 @@ Namespace DevExpress.XtraGrid
             Grid.Focus()
         End Sub
 
-        Public Sub ShowPrintPreview()
-        End Sub
         Public Sub Print()
         End Sub
 
@@ -268,12 +256,6 @@ Namespace DevExpress.XtraGrid
             _init = Math.Max(0, _init - 1)
             If _init = 0 Then BindGrid()
         End Sub
-    End Class
-
-    Public Class GridLevelNode
-        Public ReadOnly Property Nodes As New List(Of GridLevelNode)
-        Public Property RelationName As String
-        Public Property LevelTemplate As BaseView
     End Class
 
     Public Class ViewRepositoryCollection
@@ -360,7 +342,7 @@ Namespace DevExpress.XtraGrid
 
     Public Class StyleFormatConditionCollection
         Inherits ObjectModel.Collection(Of StyleFormatCondition)
-        Public Event CollectionChanged As EventHandler
+        Friend Event CollectionChanged As EventHandler
         Public Sub AddRange(ByVal items As StyleFormatCondition())
             For Each i In items
                 Add(i)
@@ -387,7 +369,6 @@ Namespace DevExpress.XtraGrid
         Public Property FieldName As String = ""
         Public Property DisplayFormat As String = ""
         Public Property Tag As Object
-        Public Property SummaryValue As Object
     End Class
 
     Public Class GridGroupSummaryItem
@@ -462,7 +443,7 @@ Namespace DevExpress.XtraGrid.Columns
                 _readOnly = value : Owner?.Changed()
             End Set
         End Property
-        Public Property AllowFocus As Boolean
+        Friend Property AllowFocus As Boolean
             Get
                 Return _allowFocus
             End Get
@@ -471,24 +452,20 @@ Namespace DevExpress.XtraGrid.Columns
             End Set
         End Property
         Public Property AllowSort As DefaultBoolean = DefaultBoolean.Default
-        Public Property AllowMove As Boolean = True
-        Public Property AllowSize As Boolean = True
+        Friend Property AllowMove As Boolean = True
+        Friend Property AllowSize As Boolean = True
         Public Property AllowGroup As DefaultBoolean = DefaultBoolean.Default
-        Public Property AllowShowHide As Boolean = True
         Public Property FixedWidth As Boolean
         Public Property ShowCaption As Boolean = True
         Public Property ShowInCustomizationForm As Boolean = True
         Public Property TabStop As Boolean = True
-        Public Property AllowIncrementalSearch As Boolean = True
-        Public Property AllowMerge As DefaultBoolean
+        Friend Property AllowIncrementalSearch As Boolean = True
         ''' <summary>False keeps the column out of exported output.</summary>
         Public Property Printable As Boolean = True
     End Class
 
-    Public Class OptionsColumnFilter
+    Friend Class OptionsColumnFilter
         Public Property AllowFilter As Boolean = True
-        Public Property AllowAutoFilter As Boolean = True
-        Public Property AutoFilterCondition As Integer
     End Class
 
     ''' <summary>A column of a grid view: FieldName in the data source, Caption, width, visibility, editor and format.</summary>
@@ -522,18 +499,15 @@ Namespace DevExpress.XtraGrid.Columns
         Public Property MaxWidth As Integer
         Public Property GroupIndex As Integer = -1
         Public Property GroupInterval As DevExpress.XtraGrid.ColumnGroupInterval
-        Public Property SortIndex As Integer = -1
-        Public Property UnboundType As DevExpress.Data.UnboundColumnType
-        Public Property UnboundExpression As String = ""
+        Friend Property SortIndex As Integer = -1
+        Friend Property UnboundType As DevExpress.Data.UnboundColumnType
         Public Property Fixed As FixedStyle
         Public Property ImageOptions As New ImageOptions
-        Public Property CustomizationCaption As String = ""
-        Public Property ShowButtonMode As Integer
+        Friend Property ShowButtonMode As Integer
         Public ReadOnly Property AppearanceCell As New AppearanceObject
         Public ReadOnly Property AppearanceHeader As New AppearanceObject
-        Public ReadOnly Property OptionsFilter As New OptionsColumnFilter
+        Friend ReadOnly Property OptionsFilter As New OptionsColumnFilter
         Public ReadOnly Property Summary As New GridGroupSummaryItemCollection
-        Public Property SummaryItem As New GridColumnSummaryItem
 
         Public Property FieldName As String
             Get
@@ -551,7 +525,7 @@ Namespace DevExpress.XtraGrid.Columns
                 _caption = If(value, "") : Changed()
             End Set
         End Property
-        Public ReadOnly Property GetCaption As String
+        Friend ReadOnly Property GetCaption As String
             Get
                 Return If(_caption <> "", _caption, _fieldName)
             End Get
@@ -596,11 +570,6 @@ Namespace DevExpress.XtraGrid.Columns
             Set(value As RepositoryItem)
                 _columnEdit = value : Changed()
             End Set
-        End Property
-        Public ReadOnly Property RealColumnEdit As RepositoryItem
-            Get
-                Return _columnEdit
-            End Get
         End Property
         Public ReadOnly Property OptionsColumn As OptionsColumn
             Get
@@ -674,7 +643,7 @@ Namespace DevExpress.XtraGrid.Columns
         Public Function ColumnByFieldName(ByVal sFieldName As String) As GridColumn
             Return Me.FirstOrDefault(Function(c) String.Equals(c.FieldName, sFieldName, StringComparison.OrdinalIgnoreCase))
         End Function
-        Public Function ColumnByName(ByVal sName As String) As GridColumn
+        Friend Function ColumnByName(ByVal sName As String) As GridColumn
             Return Me.FirstOrDefault(Function(c) String.Equals(c.Name, sName, StringComparison.OrdinalIgnoreCase))
         End Function
         Public Sub AddRange(ByVal cols As GridColumn())

@@ -30,7 +30,7 @@ Namespace DevExpress.XtraGrid.Views.Base
         Public Sub New(ByVal iPrev As Integer, ByVal iFocused As Integer)
             PrevFocusedRowHandle = iPrev : FocusedRowHandle = iFocused
         End Sub
-        Public ReadOnly Property PrevFocusedRowHandle As Integer
+        Friend ReadOnly Property PrevFocusedRowHandle As Integer
         Public ReadOnly Property FocusedRowHandle As Integer
     End Class
     Public Delegate Sub FocusedRowChangedEventHandler(ByVal sender As Object, ByVal e As FocusedRowChangedEventArgs)
@@ -40,86 +40,22 @@ Namespace DevExpress.XtraGrid.Views.Base
         Public Sub New(ByVal oPrev As GridColumn, ByVal oFocused As GridColumn)
             PrevFocusedColumn = oPrev : FocusedColumn = oFocused
         End Sub
-        Public ReadOnly Property PrevFocusedColumn As GridColumn
+        Friend ReadOnly Property PrevFocusedColumn As GridColumn
         Public ReadOnly Property FocusedColumn As GridColumn
     End Class
     Public Delegate Sub FocusedColumnChangedEventHandler(ByVal sender As Object, ByVal e As FocusedColumnChangedEventArgs)
 
-    Public Class BaseContainerValidateEditorEventArgs
-        Inherits EventArgs
-        Public Sub New(ByVal oValue As Object)
-            Value = oValue
-        End Sub
-        Public Property Value As Object
-        Public Property Valid As Boolean = True
-        Public Property ErrorText As String = ""
-    End Class
-    Public Delegate Sub BaseContainerValidateEditorEventHandler(ByVal sender As Object, ByVal e As BaseContainerValidateEditorEventArgs)
-
-    Public Class ValidateRowEventArgs
-        Inherits EventArgs
-        Public Sub New(ByVal iRowHandle As Integer, ByVal oRow As Object)
-            RowHandle = iRowHandle : Row = oRow
-        End Sub
-        Public ReadOnly Property RowHandle As Integer
-        Public ReadOnly Property Row As Object
-        Public Property Valid As Boolean = True
-        Public Property ErrorText As String = ""
-    End Class
-    Public Delegate Sub ValidateRowEventHandler(ByVal sender As Object, ByVal e As ValidateRowEventArgs)
-
-    Public Class InitNewRowEventArgs
-        Inherits EventArgs
-        Public Sub New(ByVal iRowHandle As Integer)
-            RowHandle = iRowHandle
-        End Sub
-        Public ReadOnly Property RowHandle As Integer
-    End Class
-    Public Delegate Sub InitNewRowEventHandler(ByVal sender As Object, ByVal e As InitNewRowEventArgs)
-
-    Public Class CustomColumnDisplayTextEventArgs
+    Friend Class CustomColumnDisplayTextEventArgs
         Inherits EventArgs
         Public Sub New(ByVal iListIndex As Integer, ByVal oColumn As GridColumn, ByVal oValue As Object, ByVal sText As String)
             ListSourceRowIndex = iListIndex : Column = oColumn : Value = oValue : DisplayText = sText
         End Sub
-        Public ReadOnly Property ListSourceRowIndex As Integer
+        Friend ReadOnly Property ListSourceRowIndex As Integer
         Public ReadOnly Property Column As GridColumn
         Public ReadOnly Property Value As Object
         Public Property DisplayText As String
     End Class
-    Public Delegate Sub CustomColumnDisplayTextEventHandler(ByVal sender As Object, ByVal e As CustomColumnDisplayTextEventArgs)
-
-    Public Class CustomRowCellEditEventArgs
-        Inherits EventArgs
-        Public Sub New(ByVal iRowHandle As Integer, ByVal oColumn As GridColumn, ByVal oItem As RepositoryItem)
-            RowHandle = iRowHandle : Column = oColumn : RepositoryItem = oItem
-        End Sub
-        Public ReadOnly Property RowHandle As Integer
-        Public ReadOnly Property Column As GridColumn
-        Public Property RepositoryItem As RepositoryItem
-    End Class
-    Public Delegate Sub CustomRowCellEditEventHandler(ByVal sender As Object, ByVal e As CustomRowCellEditEventArgs)
-
-    Public Class RowCellStyleEventArgs
-        Inherits EventArgs
-        Public Sub New(ByVal iRowHandle As Integer, ByVal oColumn As GridColumn, ByVal oValue As Object, ByVal oAppearance As AppearanceObject)
-            RowHandle = iRowHandle : Column = oColumn : CellValue = oValue : Appearance = oAppearance
-        End Sub
-        Public ReadOnly Property RowHandle As Integer
-        Public ReadOnly Property Column As GridColumn
-        Public ReadOnly Property CellValue As Object
-        Public ReadOnly Property Appearance As AppearanceObject
-    End Class
-    Public Delegate Sub RowCellStyleEventHandler(ByVal sender As Object, ByVal e As RowCellStyleEventArgs)
-
-    Public Class RowObjectEventArgs
-        Inherits EventArgs
-        Public Sub New(ByVal iRowHandle As Integer, ByVal oRow As Object)
-            RowHandle = iRowHandle : Row = oRow
-        End Sub
-        Public ReadOnly Property RowHandle As Integer
-        Public ReadOnly Property Row As Object
-    End Class
+    Friend Delegate Sub CustomColumnDisplayTextEventHandler(ByVal sender As Object, ByVal e As CustomColumnDisplayTextEventArgs)
 
     ''' <summary>The base of the grid views: the owning GridControl and a name.</summary>
     Public Class BaseView
@@ -128,20 +64,19 @@ Namespace DevExpress.XtraGrid.Views.Base
         Private _grid As GridControl
         Public Property Name As String = ""
         Public Property Tag As Object
-        Public Property ViewCaption As String = ""
-        Public Property DetailHeight As Integer = 350
+        Friend Property ViewCaption As String = ""
         Public ReadOnly Property Appearance As New GridViewAppearances
         Public ReadOnly Property PaintAppearance As New GridViewAppearances
         Public Event DataSourceChanged As EventHandler
         Public Event Click As EventHandler
         Public Event DoubleClick As EventHandler
         Public Event KeyDown As KeyEventHandler
-        Public Event KeyUp As KeyEventHandler
-        Public Event KeyPress As KeyPressEventHandler
+        Friend Event KeyUp As KeyEventHandler
+        Friend Event KeyPress As KeyPressEventHandler
         Public Event MouseDown As MouseEventHandler
-        Public Event MouseUp As MouseEventHandler
+        Friend Event MouseUp As MouseEventHandler
         Public Event MouseMove As MouseEventHandler
-        Public Event GotFocus As EventHandler
+        Friend Event GotFocus As EventHandler
         Public Event LostFocus As EventHandler
 
         Public Property GridControl As GridControl
@@ -237,12 +172,6 @@ Namespace DevExpress.XtraGrid.Views.Base
         End Sub
         Public Overridable Sub EndUpdate()
         End Sub
-        Public Sub BeginDataUpdate()
-            BeginUpdate()
-        End Sub
-        Public Sub EndDataUpdate()
-            EndUpdate()
-        End Sub
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
             BeginUpdate()
         End Sub
@@ -271,27 +200,15 @@ Namespace DevExpress.XtraGrid.Views.Base
             End Set
         End Property
         Public Property FocusLeaveOnTab As Boolean
-        Public Property AutoPopulateColumns As Boolean = True
-        Public Property AllowAddRows As DefaultBoolean
-        Public Property AllowDeleteRows As DefaultBoolean
-        Public Property EditorShowMode As DevExpress.Utils.EditorShowMode
-        Public Property ImmediateUpdateRowPosition As Boolean = True
-        Public Property AutoSelectAllInEditor As Boolean = True
-        Public Property AllowIncrementalSearch As Boolean
-        Public Property CacheValuesOnRowUpdating As Integer
-        Public Property KeepFocusedRowOnUpdate As Boolean = True
-        Public Property AutoExpandAllGroups As Boolean
-        Public Property AllowFixedGroups As DefaultBoolean
-        Public Property AllowPartialRedrawOnScrolling As Boolean
-        Public Property CopyToClipboardWithColumnHeaders As Boolean = True
-        Public Property SmartVertScrollBar As Boolean = True
+        Friend Property AutoPopulateColumns As Boolean = True
+        Friend Property EditorShowMode As DevExpress.Utils.EditorShowMode
+        Friend Property AllowIncrementalSearch As Boolean
     End Class
 
     Public Class ColumnViewOptionsView
         Friend Owner As ColumnView
         Public Property ShowFilterPanelMode As ShowFilterPanelMode
-        Public Property ShowViewCaption As Boolean
-        Public Property AnimationType As Integer
+        Friend Property AnimationType As Integer
     End Class
 
     Public Class ColumnViewOptionsSelection
@@ -307,27 +224,12 @@ Namespace DevExpress.XtraGrid.Views.Base
         End Property
         Public Property EnableAppearanceFocusedCell As Boolean = True
         Public Property EnableAppearanceFocusedRow As Boolean = True
-        Public Property EnableAppearanceHideSelection As Boolean = True
-        Public Property InvertSelection As Boolean
-        Public Property UseIndicatorForSelection As Boolean = True
+        Friend Property InvertSelection As Boolean
+        Friend Property UseIndicatorForSelection As Boolean = True
         Public Property MultiSelectMode As GridMultiSelectMode
-        Public Property ShowCheckBoxSelectorInColumnHeader As DefaultBoolean
-        Public Property CheckBoxSelectorColumnWidth As Integer
-        Public Property ResetSelectionClickOutsideCheckboxSelector As Boolean
     End Class
 
-    Public Class ColumnViewOptionsFilter
-        Public Property AllowFilterEditor As Boolean = True
-        Public Property AllowColumnMRUFilterList As Boolean = True
-        Public Property AllowMRUFilterList As Boolean = True
-        Public Property ShowAllTableValuesInFilterPopup As Boolean
-        Public Property AllowFilterIncrementalSearch As Boolean = True
-    End Class
-
-    Public Class ColumnViewOptionsFind
-        Public Property AlwaysVisible As Boolean
-        Public Property FindNullPrompt As String = ""
-        Public Property ShowFindButton As Boolean = True
+    Friend Class ColumnViewOptionsFilter
     End Class
 
     ''' <summary>A view with columns over the rows of the data source.</summary>
@@ -348,22 +250,11 @@ Namespace DevExpress.XtraGrid.Views.Base
         Friend ReadOnly _optionsSelection As New ColumnViewOptionsSelection
 
         Public Event CellValueChanged As CellValueChangedEventHandler
-        Public Event CellValueChanging As CellValueChangedEventHandler
         Public Event FocusedRowChanged As FocusedRowChangedEventHandler
         Public Event FocusedColumnChanged As FocusedColumnChangedEventHandler
-        Public Event ShowingEditor As CancelEventHandler
         Public Event ShownEditor As EventHandler
-        Public Event HiddenEditor As EventHandler
-        Public Event ValidatingEditor As BaseContainerValidateEditorEventHandler
-        Public Event ValidateRow As ValidateRowEventHandler
-        Public Event InitNewRow As InitNewRowEventHandler
-        Public Event CustomColumnDisplayText As CustomColumnDisplayTextEventHandler
-        Public Event CustomRowCellEdit As CustomRowCellEditEventHandler
-        Public Event SelectionChanged As EventHandler
-        Public Event ColumnFilterChanged As EventHandler
-        Public Event EndSorting As EventHandler
-        Public Event RowUpdated As EventHandler
-        Public Event RowDeleted As EventHandler
+        Friend Event CustomColumnDisplayText As CustomColumnDisplayTextEventHandler
+        Friend Event SelectionChanged As EventHandler
 
         Public Sub New()
             _columns = New GridColumnCollection(Me)
@@ -398,18 +289,11 @@ Namespace DevExpress.XtraGrid.Views.Base
                 Return _optionsSelection
             End Get
         End Property
-        Public ReadOnly Property OptionsFilter As New ColumnViewOptionsFilter
-        Public ReadOnly Property OptionsFind As New ColumnViewOptionsFind
+        Friend ReadOnly Property OptionsFilter As New ColumnViewOptionsFilter
         Public Property ActiveFilterEnabled As Boolean = True
-        Public Property ActiveFilterString As String = ""
         Public ReadOnly Property VisibleColumns As List(Of GridColumn)
             Get
                 Return _columns.Where(Function(c) c.Visible).OrderBy(Function(c) c.VisibleIndex).ToList()
-            End Get
-        End Property
-        Public ReadOnly Property SortedColumns As List(Of GridColumn)
-            Get
-                Return _sortInfo.Select(Function(s) s.Column).ToList()
             End Get
         End Property
         Public ReadOnly Property DataController As DataControllerInfo
@@ -428,11 +312,6 @@ Namespace DevExpress.XtraGrid.Views.Base
                     Return If(_view.GridControl IsNot Nothing, _view.GridControl.DataSource, Nothing)
                 End Get
             End Property
-            Public ReadOnly Property ListSourceRowCount As Integer
-                Get
-                    Return _view.RowCount
-                End Get
-            End Property
         End Class
 
 #Region "rows"
@@ -447,48 +326,18 @@ Namespace DevExpress.XtraGrid.Views.Base
                 Return If(lst Is Nothing, 0, lst.Count)
             End Get
         End Property
-        Public ReadOnly Property DataRowCount As Integer
-            Get
-                Return RowCount
-            End Get
-        End Property
 
         Private Function ResolveHandle(ByVal iRowHandle As Integer) As Integer
             If iRowHandle = GridControl.NewItemRowHandle Then Return _lastAddedRow
             Return iRowHandle
         End Function
 
-        Public Function IsValidRowHandle(ByVal iRowHandle As Integer) As Boolean
-            iRowHandle = ResolveHandle(iRowHandle)
-            Return iRowHandle >= 0 AndAlso iRowHandle < RowCount
-        End Function
-        Public Function IsDataRow(ByVal iRowHandle As Integer) As Boolean
-            Return IsValidRowHandle(iRowHandle)
-        End Function
-        Public Function IsNewItemRow(ByVal iRowHandle As Integer) As Boolean
-            Return iRowHandle = GridControl.NewItemRowHandle
-        End Function
-        Public Function IsGroupRow(ByVal iRowHandle As Integer) As Boolean
-            Return False
-        End Function
-
         ''' <summary>The list item (a DataRowView for tables) at the row handle.</summary>
-        Public Function GetRow(ByVal iRowHandle As Integer) As Object
+        Friend Function GetRow(ByVal iRowHandle As Integer) As Object
             iRowHandle = ResolveHandle(iRowHandle)
             Dim lst = GetList()
             If lst Is Nothing OrElse iRowHandle < 0 OrElse iRowHandle >= lst.Count Then Return Nothing
             Return lst(iRowHandle)
-        End Function
-        Public Function GetDataRow(ByVal iRowHandle As Integer) As DataRow
-            Dim o = GetRow(iRowHandle)
-            If TypeOf o Is DataRowView Then Return CType(o, DataRowView).Row
-            Return TryCast(o, DataRow)
-        End Function
-        Public Function GetFocusedRow() As Object
-            Return GetRow(FocusedRowHandle)
-        End Function
-        Public Function GetFocusedDataRow() As DataRow
-            Return GetDataRow(FocusedRowHandle)
         End Function
         Public Function GetDataSourceRowIndex(ByVal iRowHandle As Integer) As Integer
             iRowHandle = ResolveHandle(iRowHandle)
@@ -496,12 +345,6 @@ Namespace DevExpress.XtraGrid.Views.Base
         End Function
         Public Function GetRowHandle(ByVal iDataSourceIndex As Integer) As Integer
             Return If(iDataSourceIndex >= 0 AndAlso iDataSourceIndex < RowCount, iDataSourceIndex, GridControl.InvalidRowHandle)
-        End Function
-        Public Function GetVisibleIndex(ByVal iRowHandle As Integer) As Integer
-            Return ResolveHandle(iRowHandle)
-        End Function
-        Public Function GetVisibleRowHandle(ByVal iVisibleIndex As Integer) As Integer
-            Return GetRowHandle(iVisibleIndex)
         End Function
 
         Friend Function GetColumnType(ByVal col As GridColumn) As Type
@@ -519,13 +362,7 @@ Namespace DevExpress.XtraGrid.Views.Base
             Return GetType(Object)
         End Function
 
-        Private Function FieldExists(ByVal oRow As Object, ByVal sField As String) As Boolean
-            If TypeOf oRow Is DataRowView Then Return CType(oRow, DataRowView).Row.Table.Columns.Contains(sField)
-            If TypeOf oRow Is DataRow Then Return CType(oRow, DataRow).Table.Columns.Contains(sField)
-            Return oRow IsNot Nothing AndAlso TypeDescriptor.GetProperties(oRow).Find(sField, True) IsNot Nothing
-        End Function
-
-        Public Function GetRowCellValue(ByVal iRowHandle As Integer, ByVal sFieldName As String) As Object
+        Friend Function GetRowCellValue(ByVal iRowHandle As Integer, ByVal sFieldName As String) As Object
             Dim oRow = GetRow(iRowHandle)
             If oRow Is Nothing OrElse String.IsNullOrEmpty(sFieldName) Then Return Nothing
             If TypeOf oRow Is DataRowView Then
@@ -537,7 +374,7 @@ Namespace DevExpress.XtraGrid.Views.Base
             If pd IsNot Nothing Then Return pd.GetValue(oRow)
             Return GetUnboundValue(ResolveHandle(iRowHandle), sFieldName)
         End Function
-        Public Function GetRowCellValue(ByVal iRowHandle As Integer, ByVal oColumn As GridColumn) As Object
+        Friend Function GetRowCellValue(ByVal iRowHandle As Integer, ByVal oColumn As GridColumn) As Object
             If oColumn Is Nothing Then Return Nothing
             Return GetRowCellValue(iRowHandle, oColumn.FieldName)
         End Function
@@ -547,37 +384,21 @@ Namespace DevExpress.XtraGrid.Views.Base
         Public Function GetFocusedRowCellValue(ByVal oColumn As GridColumn) As Object
             Return GetRowCellValue(FocusedRowHandle, oColumn)
         End Function
-        Public Function GetRowCellDisplayText(ByVal iRowHandle As Integer, ByVal oColumn As GridColumn) As String
+        Friend Function GetRowCellDisplayText(ByVal iRowHandle As Integer, ByVal oColumn As GridColumn) As String
             If oColumn Is Nothing Then Return ""
             Return DisplayText(iRowHandle, oColumn, GetRowCellValue(iRowHandle, oColumn))
         End Function
-        Public Function GetRowCellDisplayText(ByVal iRowHandle As Integer, ByVal sFieldName As String) As String
+        Friend Function GetRowCellDisplayText(ByVal iRowHandle As Integer, ByVal sFieldName As String) As String
             Dim c = _columns.ColumnByFieldName(sFieldName)
             If c Is Nothing Then Return Convert.ToString(GetRowCellValue(iRowHandle, sFieldName))
             Return GetRowCellDisplayText(iRowHandle, c)
         End Function
-        Public Function GetFocusedRowCellDisplayText(ByVal oColumn As GridColumn) As String
+        Friend Function GetFocusedRowCellDisplayText(ByVal oColumn As GridColumn) As String
             Return GetRowCellDisplayText(FocusedRowHandle, oColumn)
         End Function
-        Public Function GetFocusedRowCellDisplayText(ByVal sFieldName As String) As String
+        Friend Function GetFocusedRowCellDisplayText(ByVal sFieldName As String) As String
             Return GetRowCellDisplayText(FocusedRowHandle, sFieldName)
         End Function
-        Public ReadOnly Property FocusedValue As Object
-            Get
-                Return If(_focusedColumn Is Nothing, Nothing, GetFocusedRowCellValue(_focusedColumn))
-            End Get
-        End Property
-        Public Property EditingValue As Object
-            Get
-                Dim g = InnerGrid
-                If g IsNot Nothing AndAlso g.IsCurrentCellInEditMode AndAlso g.EditingControl IsNot Nothing Then Return g.EditingControl.Text
-                Return FocusedValue
-            End Get
-            Set(value As Object)
-                Dim g = InnerGrid
-                If g IsNot Nothing AndAlso g.IsCurrentCellInEditMode AndAlso g.EditingControl IsNot Nothing Then g.EditingControl.Text = Convert.ToString(value)
-            End Set
-        End Property
 
         Friend Function DisplayText(ByVal iRowHandle As Integer, ByVal oColumn As GridColumn, ByVal oValue As Object) As String
             Dim s As String
@@ -605,7 +426,7 @@ Namespace DevExpress.XtraGrid.Views.Base
         End Function
 
         ''' <summary>Writes a value into the row (the data row, the object's property, or an unbound column) and raises CellValueChanged.</summary>
-        Public Sub SetRowCellValue(ByVal iRowHandle As Integer, ByVal sFieldName As String, ByVal oValue As Object)
+        Friend Sub SetRowCellValue(ByVal iRowHandle As Integer, ByVal sFieldName As String, ByVal oValue As Object)
             Dim oRow = GetRow(iRowHandle)
             If oRow Is Nothing OrElse String.IsNullOrEmpty(sFieldName) Then Exit Sub
             If TypeOf oRow Is DataRowView AndAlso CType(oRow, DataRowView).Row.Table.Columns.Contains(sFieldName) Then
@@ -635,65 +456,19 @@ Namespace DevExpress.XtraGrid.Views.Base
             End If
             RaiseEvent CellValueChanged(Me, New CellValueChangedEventArgs(ResolveHandle(iRowHandle), If(_columns.ColumnByFieldName(sFieldName), New GridColumn With {.FieldName = sFieldName}), oValue))
         End Sub
-        Public Sub SetRowCellValue(ByVal iRowHandle As Integer, ByVal oColumn As GridColumn, ByVal oValue As Object)
+        Friend Sub SetRowCellValue(ByVal iRowHandle As Integer, ByVal oColumn As GridColumn, ByVal oValue As Object)
             If oColumn Is Nothing Then Exit Sub
             SetRowCellValue(iRowHandle, oColumn.FieldName, oValue)
         End Sub
-        Public Sub SetFocusedRowCellValue(ByVal sFieldName As String, ByVal oValue As Object)
+        Friend Sub SetFocusedRowCellValue(ByVal sFieldName As String, ByVal oValue As Object)
             SetRowCellValue(FocusedRowHandle, sFieldName, oValue)
         End Sub
-        Public Sub SetFocusedRowCellValue(ByVal oColumn As GridColumn, ByVal oValue As Object)
+        Friend Sub SetFocusedRowCellValue(ByVal oColumn As GridColumn, ByVal oValue As Object)
             SetRowCellValue(FocusedRowHandle, oColumn, oValue)
-        End Sub
-        Public Sub SetFocusedValue(ByVal oValue As Object)
-            If _focusedColumn IsNot Nothing Then SetFocusedRowCellValue(_focusedColumn, oValue)
-        End Sub
-
-        ''' <summary>Appends a row to the data source, focuses it and raises InitNewRow.</summary>
-        Public Overridable Sub AddNewRow()
-            Dim lst = GetList()
-            If lst Is Nothing Then Exit Sub
-            Dim iNew As Integer
-            If TypeOf lst Is DataView Then
-                Dim dv = CType(lst, DataView)
-                Dim dr = dv.Table.NewRow()
-                For Each c As DataColumn In dv.Table.Columns
-                    If Not c.AllowDBNull AndAlso dr.IsNull(c) AndAlso Not c.AutoIncrement Then
-                        If c.DataType Is GetType(String) Then
-                            dr(c) = ""
-                        ElseIf c.DataType Is GetType(Boolean) Then
-                            dr(c) = False
-                        ElseIf c.DataType Is GetType(DateTime) Then
-                            dr(c) = DateTime.Today
-                        ElseIf c.DataType.IsValueType Then
-                            dr(c) = Activator.CreateInstance(c.DataType)
-                        End If
-                    End If
-                Next
-                dv.Table.Rows.Add(dr)
-                iNew = -1
-                For i = 0 To dv.Count - 1
-                    If dv(i).Row Is dr Then iNew = i : Exit For
-                Next
-            ElseIf TypeOf lst Is IBindingList AndAlso CType(lst, IBindingList).AllowNew Then
-                CType(lst, IBindingList).AddNew()
-                If TypeOf lst Is ICancelAddNew Then CType(lst, ICancelAddNew).EndNew(lst.Count - 1)
-                iNew = lst.Count - 1
-            Else
-                Dim tItem = lst.GetType().GetGenericArguments().FirstOrDefault()
-                If tItem Is Nothing OrElse lst.IsFixedSize Then Exit Sub
-                lst.Add(Activator.CreateInstance(tItem))
-                iNew = lst.Count - 1
-                GridControl.RefreshDataSource()
-            End If
-            _lastAddedRow = iNew
-            RefreshData()
-            FocusedRowHandle = iNew
-            RaiseEvent InitNewRow(Me, New InitNewRowEventArgs(iNew))
         End Sub
 
         ''' <summary>Takes the row out of the data source.</summary>
-        Public Overridable Sub DeleteRow(ByVal iRowHandle As Integer)
+        Friend Overridable Sub DeleteRow(ByVal iRowHandle As Integer)
             Dim lst = GetList()
             iRowHandle = ResolveHandle(iRowHandle)
             If lst Is Nothing OrElse iRowHandle < 0 OrElse iRowHandle >= lst.Count Then Exit Sub
@@ -704,7 +479,6 @@ Namespace DevExpress.XtraGrid.Views.Base
                 lst.RemoveAt(iRowHandle)
                 If Not TypeOf lst Is IBindingList Then GridControl.RefreshDataSource()
             End If
-            RaiseEvent RowDeleted(Me, EventArgs.Empty)
             RefreshData()
             SetFocusedRowInternal(Math.Min(iFocused, RowCount - 1))
         End Sub
@@ -714,17 +488,6 @@ Namespace DevExpress.XtraGrid.Views.Base
             Next
         End Sub
 
-        Public Function UpdateCurrentRow() As Boolean
-            CloseEditor()
-            Dim o = GetRow(FocusedRowHandle)
-            If TypeOf o Is DataRowView Then CType(o, DataRowView).EndEdit()
-            RaiseEvent RowUpdated(Me, EventArgs.Empty)
-            Return True
-        End Function
-        Public Sub CancelUpdateCurrentRow()
-            Dim g = InnerGrid
-            If g IsNot Nothing Then g.CancelEdit()
-        End Sub
 #End Region
 
 #Region "focus and selection"
@@ -808,12 +571,6 @@ Namespace DevExpress.XtraGrid.Views.Base
         Public Sub MoveNext()
             If _focusedRow < RowCount - 1 Then FocusedRowHandle = _focusedRow + 1
         End Sub
-        Public Sub MovePrev()
-            If _focusedRow > 0 Then FocusedRowHandle = _focusedRow - 1
-        End Sub
-        Public Sub MoveBy(ByVal iDelta As Integer)
-            FocusedRowHandle = Math.Max(0, Math.Min(RowCount - 1, _focusedRow + iDelta))
-        End Sub
         Public Property TopRowIndex As Integer
             Get
                 Dim g = InnerGrid
@@ -829,11 +586,8 @@ Namespace DevExpress.XtraGrid.Views.Base
                 End If
             End Set
         End Property
-        Public Sub MakeRowVisible(ByVal iRowHandle As Integer)
-            TopRowIndex = iRowHandle
-        End Sub
 
-        Public Function GetSelectedRows() As Integer()
+        Friend Function GetSelectedRows() As Integer()
             Dim g = InnerGrid
             If g Is Nothing Then Return If(_focusedRow >= 0, New Integer() {_focusedRow}, New Integer() {})
             Dim rows = g.SelectedRows.Cast(Of DataGridViewRow).Select(Function(r) r.Index).ToList()
@@ -851,10 +605,6 @@ Namespace DevExpress.XtraGrid.Views.Base
             Dim g = InnerGrid
             If g IsNot Nothing AndAlso iRowHandle >= 0 AndAlso iRowHandle < g.Rows.Count Then g.Rows(iRowHandle).Selected = True
         End Sub
-        Public Sub UnselectRow(ByVal iRowHandle As Integer)
-            Dim g = InnerGrid
-            If g IsNot Nothing AndAlso iRowHandle >= 0 AndAlso iRowHandle < g.Rows.Count Then g.Rows(iRowHandle).Selected = False
-        End Sub
         Public Sub ClearSelection()
             Dim g = InnerGrid
             If g IsNot Nothing Then g.ClearSelection()
@@ -863,9 +613,6 @@ Namespace DevExpress.XtraGrid.Views.Base
             Dim g = InnerGrid
             If g IsNot Nothing Then g.SelectAll()
         End Sub
-        Public Function IsRowSelected(ByVal iRowHandle As Integer) As Boolean
-            Return GetSelectedRows().Contains(iRowHandle)
-        End Function
 #End Region
 
 #Region "editor"
@@ -873,12 +620,6 @@ Namespace DevExpress.XtraGrid.Views.Base
             Get
                 Dim g = InnerGrid
                 Return If(g Is Nothing, Nothing, g.EditingControl)
-            End Get
-        End Property
-        Public ReadOnly Property IsEditing As Boolean
-            Get
-                Dim g = InnerGrid
-                Return g IsNot Nothing AndAlso g.IsCurrentCellInEditMode
             End Get
         End Property
         Public Sub ShowEditor()
@@ -892,15 +633,11 @@ Namespace DevExpress.XtraGrid.Views.Base
                 g.EndEdit()
             End If
         End Sub
-        Public Function PostEditor() As Boolean
+        Friend Function PostEditor() As Boolean
             Dim g = InnerGrid
             If g IsNot Nothing AndAlso g.IsCurrentCellDirty Then Return g.CommitEdit(DataGridViewDataErrorContexts.Commit)
             Return True
         End Function
-        Public Sub HideEditor()
-            Dim g = InnerGrid
-            If g IsNot Nothing AndAlso g.IsCurrentCellInEditMode Then g.CancelEdit() : g.EndEdit()
-        End Sub
 #End Region
 
 #Region "columns on the DataGridView"
@@ -934,8 +671,6 @@ Namespace DevExpress.XtraGrid.Views.Base
             AddHandler g.CellBeginEdit, AddressOf Grid_CellBeginEdit
             AddHandler g.EditingControlShowing, AddressOf Grid_EditingControlShowing
             AddHandler g.CellEndEdit, AddressOf Grid_CellEndEdit
-            AddHandler g.CellValidating, AddressOf Grid_CellValidating
-            AddHandler g.RowValidating, AddressOf Grid_RowValidating
             AddHandler g.CellFormatting, AddressOf Grid_CellFormatting
             AddHandler g.SelectionChanged, AddressOf Grid_SelectionChanged
             AddHandler g.Sorted, AddressOf Grid_Sorted
@@ -954,8 +689,6 @@ Namespace DevExpress.XtraGrid.Views.Base
                 RemoveHandler g.CellBeginEdit, AddressOf Grid_CellBeginEdit
                 RemoveHandler g.EditingControlShowing, AddressOf Grid_EditingControlShowing
                 RemoveHandler g.CellEndEdit, AddressOf Grid_CellEndEdit
-                RemoveHandler g.CellValidating, AddressOf Grid_CellValidating
-                RemoveHandler g.RowValidating, AddressOf Grid_RowValidating
                 RemoveHandler g.CellFormatting, AddressOf Grid_CellFormatting
                 RemoveHandler g.SelectionChanged, AddressOf Grid_SelectionChanged
                 RemoveHandler g.Sorted, AddressOf Grid_Sorted
@@ -997,7 +730,7 @@ Namespace DevExpress.XtraGrid.Views.Base
         End Sub
 
         ''' <summary>Makes a visible column for each field of the data source.</summary>
-        Public Sub PopulateColumns()
+        Friend Sub PopulateColumns()
             BeginUpdate()
             _columns.Clear()
             Dim lst = GetList()
@@ -1018,7 +751,7 @@ Namespace DevExpress.XtraGrid.Views.Base
             End If
             EndUpdate()
         End Sub
-        Public Sub PopulateColumns(ByVal oDataSource As Object)
+        Friend Sub PopulateColumns(ByVal oDataSource As Object)
             PopulateColumns()
         End Sub
 
@@ -1141,10 +874,6 @@ Namespace DevExpress.XtraGrid.Views.Base
         Public Sub EndSort()
             EndUpdate()
             ApplySortInfo()
-            RaiseEvent EndSorting(Me, EventArgs.Empty)
-        End Sub
-        Public Sub ClearColumnsFilter()
-            ActiveFilterString = ""
         End Sub
 
         Public Overrides Sub RefreshData()
@@ -1157,10 +886,7 @@ Namespace DevExpress.XtraGrid.Views.Base
             End If
             If _focusedRow >= RowCount Then SetFocusedRowInternal(RowCount - 1)
         End Sub
-        Public Sub RefreshRow(ByVal iRowHandle As Integer)
-            InvalidateRow(iRowHandle)
-        End Sub
-        Public Sub InvalidateRow(ByVal iRowHandle As Integer)
+        Friend Sub InvalidateRow(ByVal iRowHandle As Integer)
             Dim g = InnerGrid
             If g IsNot Nothing AndAlso iRowHandle >= 0 AndAlso iRowHandle < g.Rows.Count Then g.InvalidateRow(iRowHandle)
         End Sub
@@ -1412,14 +1138,8 @@ Namespace DevExpress.XtraGrid.Views.Base
         Private _inEdit As Boolean
 
         Private Sub Grid_CellBeginEdit(sender As Object, e As DataGridViewCellCancelEventArgs)
-            Dim ce As New CancelEventArgs
-            RaiseEvent ShowingEditor(Me, ce)
-            If ce.Cancel Then
-                e.Cancel = True
-            Else
-                _inEdit = True
-                _editStartValue = GetRowCellValue(e.RowIndex, ColumnOfGridColumn(e.ColumnIndex))
-            End If
+            _inEdit = True
+            _editStartValue = GetRowCellValue(e.RowIndex, ColumnOfGridColumn(e.ColumnIndex))
         End Sub
         Private _editStartValue As Object
 
@@ -1449,31 +1169,6 @@ Namespace DevExpress.XtraGrid.Views.Base
 
         Private Sub Grid_CellEndEdit(sender As Object, e As DataGridViewCellEventArgs)
             _inEdit = False
-            RaiseEvent HiddenEditor(Me, EventArgs.Empty)
-        End Sub
-
-        Private Sub Grid_CellValidating(sender As Object, e As DataGridViewCellValidatingEventArgs)
-            Dim g = InnerGrid
-            If g Is Nothing OrElse Not g.IsCurrentCellInEditMode Then Exit Sub
-            Dim ve As New BaseContainerValidateEditorEventArgs(e.FormattedValue)
-            RaiseEvent ValidatingEditor(Me, ve)
-            If Not ve.Valid Then
-                e.Cancel = True
-                g.Rows(e.RowIndex).ErrorText = ve.ErrorText
-            Else
-                g.Rows(e.RowIndex).ErrorText = ""
-                Dim col = ColumnOfGridColumn(e.ColumnIndex)
-                If col IsNot Nothing AndAlso Not Object.Equals(Convert.ToString(g.Rows(e.RowIndex).Cells(e.ColumnIndex).FormattedValue), Convert.ToString(e.FormattedValue)) Then
-                    RaiseEvent CellValueChanging(Me, New CellValueChangedEventArgs(e.RowIndex, col, e.FormattedValue))
-                End If
-            End If
-        End Sub
-
-        Private Sub Grid_RowValidating(sender As Object, e As DataGridViewCellCancelEventArgs)
-            If _syncing > 0 OrElse e.RowIndex < 0 OrElse e.RowIndex >= RowCount Then Exit Sub
-            Dim ve As New ValidateRowEventArgs(e.RowIndex, GetRow(e.RowIndex))
-            RaiseEvent ValidateRow(Me, ve)
-            If Not ve.Valid Then e.Cancel = True
         End Sub
 
         Private Sub Grid_SelectionChanged(sender As Object, e As EventArgs)
@@ -1484,7 +1179,6 @@ Namespace DevExpress.XtraGrid.Views.Base
             _expressionCache.Clear()
             Dim g = InnerGrid
             If g IsNot Nothing AndAlso g.CurrentCell IsNot Nothing Then SetFocusedRowInternal(g.CurrentCell.RowIndex)
-            RaiseEvent EndSorting(Me, EventArgs.Empty)
         End Sub
 
         Private Sub Grid_CellFormatting(sender As Object, e As DataGridViewCellFormattingEventArgs)
@@ -1532,7 +1226,7 @@ Namespace DevExpress.XtraGrid.Views.Base
 End Namespace
 
 Namespace DevExpress.Utils
-    Public Enum EditorShowMode
+    Friend Enum EditorShowMode
         [Default] = 0
         MouseDown = 1
         MouseUp = 2
@@ -1555,13 +1249,13 @@ Namespace DevExpress.XtraGrid.Views.Grid
         VisibleAlways = 2
     End Enum
 
-    Public Enum NewItemRowPosition
+    Friend Enum NewItemRowPosition
         None = 0
         Top = 1
         Bottom = 2
     End Enum
 
-    Public Enum DrawFocusRectStyle
+    Friend Enum DrawFocusRectStyle
         None = 0
         CellFocus = 1
         RowFocus = 2
@@ -1580,7 +1274,7 @@ Namespace DevExpress.XtraGrid.Views.Grid
                 _indicator = value : Owner?.ColumnsChanged()
             End Set
         End Property
-        Public Property ShowColumnHeaders As Boolean
+        Friend Property ShowColumnHeaders As Boolean
             Get
                 Return _headers
             End Get
@@ -1596,24 +1290,14 @@ Namespace DevExpress.XtraGrid.Views.Grid
                 _autoWidth = value : Owner?.ColumnsChanged()
             End Set
         End Property
-        Public Property ShowAutoFilterRow As Boolean
+        Friend Property ShowAutoFilterRow As Boolean
         Public Property ShowFooter As Boolean
-        Public Property ShowGroupedColumns As Boolean
-        Public Property ShowHorizontalLines As DefaultBoolean = DefaultBoolean.Default
-        Public Property ShowVerticalLines As DefaultBoolean = DefaultBoolean.Default
-        Public Property RowAutoHeight As Boolean
-        Public Property EnableAppearanceEvenRow As Boolean
-        Public Property EnableAppearanceOddRow As Boolean
-        Public Property ShowDetailButtons As Boolean = True
-        Public Property ShowGroupExpandCollapseButtons As Boolean = True
-        Public Property NewItemRowPosition As NewItemRowPosition
+        Friend Property EnableAppearanceEvenRow As Boolean
+        Friend Property EnableAppearanceOddRow As Boolean
+        Friend Property NewItemRowPosition As NewItemRowPosition
         Public Property GroupFooterShowMode As GroupFooterShowMode
-        Public Property ShowPreview As Boolean
-        Public Property AllowCellMerge As Boolean
-        Public Property ShowButtonMode As Integer
-        Public Property BestFitMaxRowCount As Integer = -1
-        Public Property ColumnHeaderAutoHeight As DefaultBoolean
-        Public Property WaitAnimationOptions As Integer
+        Friend Property ShowPreview As Boolean
+        Friend Property ShowButtonMode As Integer
     End Class
 
     Public Class GridOptionsCustomization
@@ -1624,42 +1308,24 @@ Namespace DevExpress.XtraGrid.Views.Grid
         Public Property AllowColumnMoving As Boolean = True
         Public Property AllowColumnResizing As Boolean = True
         Public Property AllowRowSizing As Boolean
-        Public Property AllowChangeColumnParent As Boolean
-        Public Property AllowChangeBandParent As Boolean
-        Public Property AllowBandMoving As Boolean = True
-        Public Property AllowBandResizing As Boolean = True
-        Public Property ShowBandsInCustomizationForm As Boolean = True
+        Friend Property AllowBandMoving As Boolean = True
     End Class
 
     Public Class GridOptionsNavigation
         Public Property EnterMoveNextColumn As Boolean
         Public Property UseTabKey As Boolean = True
-        Public Property AutoFocusNewRow As Boolean
-        Public Property AutoMoveRowFocus As Boolean = True
-        Public Property UseOfficePageNavigation As Boolean = True
     End Class
 
     Public Class GridOptionsMenu
-        Public Property EnableColumnMenu As Boolean = True
-        Public Property EnableFooterMenu As Boolean = True
-        Public Property EnableGroupPanelMenu As Boolean = True
-        Public Property ShowAutoFilterRowItem As Boolean = True
-        Public Property ShowGroupSortSummaryItems As Boolean = True
+        Friend Property EnableColumnMenu As Boolean = True
+        Friend Property EnableFooterMenu As Boolean = True
+        Friend Property ShowAutoFilterRowItem As Boolean = True
         Public Property ShowGroupSummaryEditorItem As Boolean
     End Class
 
-    Public Class GridOptionsDetail
-        Public Property EnableMasterViewMode As Boolean = True
-        Public Property ShowDetailTabs As Boolean = True
-        Public Property AllowExpandEmptyDetails As Boolean
-        Public Property SmartDetailExpand As Boolean = True
-    End Class
-
     Public Class GridOptionsPrint
-        Public Property AutoWidth As Boolean = True
-        Public Property PrintHeader As Boolean = True
+        Friend Property AutoWidth As Boolean = True
         Public Property PrintFooter As Boolean = True
-        Public Property UsePrintStyles As Boolean = True
         Public Property ExpandAllDetails As Boolean
         Public Property PrintDetails As Boolean
     End Class
@@ -1667,23 +1333,15 @@ Namespace DevExpress.XtraGrid.Views.Grid
     Public Class GridViewAppearances
         Public ReadOnly Property HeaderPanel As New AppearanceObject
         Public ReadOnly Property Row As New AppearanceObject
-        Public ReadOnly Property EvenRow As New AppearanceObject
-        Public ReadOnly Property OddRow As New AppearanceObject
-        Public ReadOnly Property FocusedRow As New AppearanceObject
-        Public ReadOnly Property FocusedCell As New AppearanceObject
+        Friend ReadOnly Property EvenRow As New AppearanceObject
+        Friend ReadOnly Property OddRow As New AppearanceObject
+        Friend ReadOnly Property FocusedRow As New AppearanceObject
+        Friend ReadOnly Property FocusedCell As New AppearanceObject
         Public ReadOnly Property SelectedRow As New AppearanceObject
-        Public ReadOnly Property HideSelectionRow As New AppearanceObject
-        Public ReadOnly Property FooterPanel As New AppearanceObject
-        Public ReadOnly Property GroupPanel As New AppearanceObject
-        Public ReadOnly Property GroupRow As New AppearanceObject
-        Public ReadOnly Property GroupFooter As New AppearanceObject
+        Friend ReadOnly Property HideSelectionRow As New AppearanceObject
         Public ReadOnly Property Empty As New AppearanceObject
         Public ReadOnly Property Preview As New AppearanceObject
-        Public ReadOnly Property ViewCaption As New AppearanceObject
-        Public ReadOnly Property TopNewRow As New AppearanceObject
-        Public ReadOnly Property HorzLine As New AppearanceObject
-        Public ReadOnly Property VertLine As New AppearanceObject
-        Public ReadOnly Property BandPanel As New AppearanceObject
+        Friend ReadOnly Property ViewCaption As New AppearanceObject
     End Class
 
     Public Class RowStyleEventArgs
@@ -1693,12 +1351,11 @@ Namespace DevExpress.XtraGrid.Views.Grid
         End Sub
         Public ReadOnly Property RowHandle As Integer
         Public ReadOnly Property Appearance As AppearanceObject
-        Public Property HighPriority As Boolean
         Public ReadOnly Property State As Integer
     End Class
     Public Delegate Sub RowStyleEventHandler(ByVal sender As Object, ByVal e As RowStyleEventArgs)
 
-    Public Class RowCellClickEventArgs
+    Friend Class RowCellClickEventArgs
         Inherits MouseEventArgs
         Public Sub New(ByVal e As MouseEventArgs, ByVal iRowHandle As Integer, ByVal oColumn As GridColumn)
             MyBase.New(e.Button, e.Clicks, e.X, e.Y, e.Delta)
@@ -1706,40 +1363,16 @@ Namespace DevExpress.XtraGrid.Views.Grid
         End Sub
         Public ReadOnly Property RowHandle As Integer
         Public ReadOnly Property Column As GridColumn
-        Public ReadOnly Property CellValue As Object
         Public Property Handled As Boolean
     End Class
-    Public Delegate Sub RowCellClickEventHandler(ByVal sender As Object, ByVal e As RowCellClickEventArgs)
-
-    Public Class RowClickEventArgs
-        Inherits MouseEventArgs
-        Public Sub New(ByVal e As MouseEventArgs, ByVal iRowHandle As Integer)
-            MyBase.New(e.Button, e.Clicks, e.X, e.Y, e.Delta)
-            RowHandle = iRowHandle
-        End Sub
-        Public ReadOnly Property RowHandle As Integer
-        Public Property Handled As Boolean
-    End Class
-    Public Delegate Sub RowClickEventHandler(ByVal sender As Object, ByVal e As RowClickEventArgs)
-
-    Public Class PopupMenuShowingEventArgs
-        Inherits EventArgs
-        Public Property Allow As Boolean = True
-        Public Property HitInfo As GridHitInfo
-        Public Property Menu As Object
-        Public Property Point As Point
-    End Class
-    Public Delegate Sub PopupMenuShowingEventHandler(ByVal sender As Object, ByVal e As PopupMenuShowingEventArgs)
+    Friend Delegate Sub RowCellClickEventHandler(ByVal sender As Object, ByVal e As RowCellClickEventArgs)
 
     ''' <summary>The table view of a GridControl.</summary>
     Public Class GridView
         Inherits Base.ColumnView
         Private ReadOnly _optionsView As New GridOptionsView
         Public Event RowStyle As RowStyleEventHandler
-        Public Event RowCellStyle As Base.RowCellStyleEventHandler
-        Public Event RowCellClick As RowCellClickEventHandler
-        Public Event RowClick As RowClickEventHandler
-        Public Event PopupMenuShowing As PopupMenuShowingEventHandler
+        Friend Event RowCellClick As RowCellClickEventHandler
 
         Public Sub New()
             MyBase.New()
@@ -1758,24 +1391,11 @@ Namespace DevExpress.XtraGrid.Views.Grid
         Public ReadOnly Property OptionsCustomization As New GridOptionsCustomization
         Public ReadOnly Property OptionsNavigation As New GridOptionsNavigation
         Public ReadOnly Property OptionsMenu As New GridOptionsMenu
-        Public ReadOnly Property OptionsDetail As New GridOptionsDetail
         Public ReadOnly Property OptionsPrint As New GridOptionsPrint
         Public ReadOnly Property GroupSummary As New GridGroupSummaryItemCollection
         Public Property ColumnPanelRowHeight As Integer = -1
         Public Property RowHeight As Integer = -1
-        Public Property IndicatorWidth As Integer = -1
-        Public Property GroupFormat As String = ""
-        Public Property FocusRectStyle As DrawFocusRectStyle
-        Public Property HorzScrollVisibility As Integer
-        Public Property VertScrollVisibility As Integer
-        Public Property ScrollStyle As Integer
-        Public Property LevelIndent As Integer
-        Public Property PreviewFieldName As String = ""
-        Public ReadOnly Property GroupCount As Integer
-            Get
-                Return 0
-            End Get
-        End Property
+        Friend Property FocusRectStyle As DrawFocusRectStyle
 
         Protected Overrides Sub ApplyViewOptions(g As DataGridView)
             MyBase.ApplyViewOptions(g)
@@ -1814,13 +1434,11 @@ Namespace DevExpress.XtraGrid.Views.Grid
             Dim g = CType(sender, DataGridView)
             Dim r = g.GetCellDisplayRectangle(e.ColumnIndex, e.RowIndex, False)
             Dim me2 As New MouseEventArgs(e.Button, e.Clicks, r.X + e.X, r.Y + e.Y, e.Delta)
-            RaiseEvent RowClick(Me, New RowClickEventArgs(me2, e.RowIndex))
             If e.ColumnIndex >= 0 Then RaiseEvent RowCellClick(Me, New RowCellClickEventArgs(me2, e.RowIndex, ColumnOfGridColumn(e.ColumnIndex)))
         End Sub
 
         Protected Overrides Sub OnRowCellStyle(iRow As Integer, col As GridColumn, oValue As Object, app As AppearanceObject)
             RaiseEvent RowStyle(Me, New RowStyleEventArgs(iRow, app))
-            RaiseEvent RowCellStyle(Me, New Base.RowCellStyleEventArgs(iRow, col, oValue, app))
         End Sub
 
         ''' <summary>What lies under a point of the grid.</summary>
@@ -1852,26 +1470,16 @@ Namespace DevExpress.XtraGrid.Views.Grid
 
         Public Sub ExpandMasterRow(ByVal iRowHandle As Integer)
         End Sub
-        Public Sub CollapseMasterRow(ByVal iRowHandle As Integer)
-        End Sub
         Public Function GetDetailView(ByVal iRowHandle As Integer, ByVal iRelationIndex As Integer) As Base.BaseView
             Return Nothing
         End Function
-        Public Sub ExpandAllGroups()
-        End Sub
-        Public Sub CollapseAllGroups()
-        End Sub
-        Public Sub ShowCustomization()
-        End Sub
-        Public Sub ShowFindPanel()
-        End Sub
     End Class
 
 End Namespace
 
 Namespace DevExpress.XtraGrid.Views.Grid.ViewInfo
 
-    Public Enum GridHitTest
+    Friend Enum GridHitTest
         None = 0
         ColumnButton = 1
         Column = 2
@@ -1887,9 +1495,9 @@ Namespace DevExpress.XtraGrid.Views.Grid.ViewInfo
     Public Class GridHitInfo
         Public Property RowHandle As Integer = GridControl.InvalidRowHandle
         Public Property Column As GridColumn
-        Public Property HitTest As GridHitTest
-        Public Property HitPoint As Point
-        Public ReadOnly Property InRow As Boolean
+        Friend Property HitTest As GridHitTest
+        Friend Property HitPoint As Point
+        Friend ReadOnly Property InRow As Boolean
             Get
                 Return HitTest = GridHitTest.RowCell OrElse HitTest = GridHitTest.RowIndicator OrElse HitTest = GridHitTest.Row
             End Get
@@ -1902,16 +1510,6 @@ Namespace DevExpress.XtraGrid.Views.Grid.ViewInfo
         Public ReadOnly Property InColumn As Boolean
             Get
                 Return HitTest = GridHitTest.Column
-            End Get
-        End Property
-        Public ReadOnly Property InColumnPanel As Boolean
-            Get
-                Return HitTest = GridHitTest.Column
-            End Get
-        End Property
-        Public ReadOnly Property IsValid As Boolean
-            Get
-                Return HitTest <> GridHitTest.None
             End Get
         End Property
     End Class

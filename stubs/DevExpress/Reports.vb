@@ -22,8 +22,8 @@ Namespace DevExpress.XtraReports.UI
         Public Sub New(ByVal sEventName As String, ByVal sPropertyName As String, ByVal sExpression As String)
             EventName = sEventName : PropertyName = sPropertyName : Expression = sExpression
         End Sub
-        Public Property EventName As String = "BeforePrint"
-        Public Property PropertyName As String = ""
+        Friend Property EventName As String = "BeforePrint"
+        Friend Property PropertyName As String = ""
         Public Property Expression As String = ""
     End Class
 
@@ -71,23 +71,19 @@ Namespace DevExpress.XtraReports.UI
         Public Property Font As Font
         Public Property ForeColor As Color = Color.Black
         Public Property BackColor As Color = Color.Transparent
-        Public Property BorderColor As Color = Color.Black
-        Public Property BorderWidth As Single = 1
+        Friend Property BorderColor As Color = Color.Black
+        Friend Property BorderWidth As Single = 1
         Public Property Borders As BorderSide
         Public Property Padding As New DevExpress.XtraPrinting.PaddingInfo
         Public Property TextAlignment As TextAlignment = TextAlignment.TopLeft
         Public Property TextFormatString As String = ""
-        Public Property CanGrow As Boolean = True
-        Public Property CanShrink As Boolean
         Public Property WordWrap As Boolean = True
         Public Property Multiline As Boolean
-        Public Property KeepTogether As Boolean
         Public Property Dpi As Single = 100
-        Public Property StyleName As String = ""
         Public Property LocationF As PointF
         Public Property SizeF As SizeF = New SizeF(100, 23)
         Public ReadOnly Property ExpressionBindings As New List(Of ExpressionBinding)
-        Public ReadOnly Property StylePriority As New StylePriority
+        Friend ReadOnly Property StylePriority As New StylePriority
         Public Property WidthF As Single
             Get
                 Return SizeF.Width
@@ -118,14 +114,6 @@ Namespace DevExpress.XtraReports.UI
             End Get
             Set(value As Single)
                 LocationF = New PointF(LocationF.X, value)
-            End Set
-        End Property
-        Public Property BoundsF As RectangleF
-            Get
-                Return New RectangleF(LocationF, SizeF)
-            End Get
-            Set(value As RectangleF)
-                LocationF = value.Location : SizeF = value.Size
             End Set
         End Property
         Public ReadOnly Property Report As XtraReport
@@ -165,20 +153,16 @@ Namespace DevExpress.XtraReports.UI
         End Sub
     End Class
 
-    Public Class StylePriority
+    Friend Class StylePriority
         Public Property UseFont As Boolean = True
-        Public Property UseTextAlignment As Boolean = True
-        Public Property UseBorders As Boolean = True
-        Public Property UsePadding As Boolean = True
         Public Property UseBackColor As Boolean = True
         Public Property UseForeColor As Boolean = True
-        Public Property UseBorderColor As Boolean = True
-        Public Property UseBorderWidth As Boolean = True
+        Friend Property UseBorderColor As Boolean = True
     End Class
 
     Public Class XRLabel
         Inherits XRControl
-        Public Property AutoWidth As Boolean
+        Friend Property AutoWidth As Boolean
         Public Property Angle As Single
         Public ReadOnly Property Summary As New XRSummary
     End Class
@@ -192,7 +176,6 @@ Namespace DevExpress.XtraReports.UI
     Public Class XRPageInfo
         Inherits XRLabel
         Public Property PageInfo As PageInfo = PageInfo.NumberOfTotal
-        Public Property StartPageNumber As Integer = 1
         Friend Overrides Sub CollectText(lines As List(Of String))
         End Sub
     End Class
@@ -200,8 +183,6 @@ Namespace DevExpress.XtraReports.UI
     Public Class XRLine
         Inherits XRControl
         Public Property LineWidth As Single = 1
-        Public Property LineDirection As Integer
-        Public Property LineStyle As Drawing2D.DashStyle
         Friend Overrides Sub CollectText(lines As List(Of String))
         End Sub
     End Class
@@ -209,7 +190,6 @@ Namespace DevExpress.XtraReports.UI
     Public Class XRTableCell
         Inherits XRLabel
         Public Property Weight As Double = 1
-        Public Property RowSpan As Integer = 1
     End Class
 
     Public Class XRTableCellCollection
@@ -259,11 +239,6 @@ Namespace DevExpress.XtraReports.UI
                 Add(r)
             Next
         End Sub
-        Public ReadOnly Property FirstRow As XRTableRow
-            Get
-                Return If(Count > 0, Me(0), Nothing)
-            End Get
-        End Property
         Public ReadOnly Property LastRow As XRTableRow
             Get
                 Return If(Count > 0, Me(Count - 1), Nothing)
@@ -290,8 +265,6 @@ Namespace DevExpress.XtraReports.UI
         End Sub
         Public Shadows Sub EndInit()
         End Sub
-        Public Sub AdjustSize()
-        End Sub
         Friend Overrides Sub CollectText(lines As List(Of String))
             If Not Visible Then Exit Sub
             For Each r In _rows
@@ -304,9 +277,6 @@ Namespace DevExpress.XtraReports.UI
     Public Class Band
         Inherits XRControl
         Public Property KeepTogetherWithDetailReports As Boolean
-        Public Property PageBreak As Integer
-        Public Property RepeatEveryPage As Boolean
-        Public Property PrintOn As Integer
     End Class
 
     Public Class PageHeaderBand
@@ -314,17 +284,6 @@ Namespace DevExpress.XtraReports.UI
     End Class
     Public Class DetailBand
         Inherits Band
-        Public ReadOnly Property SortFields As New List(Of GroupField)
-    End Class
-
-    Public Class GroupField
-        Public Sub New()
-        End Sub
-        Public Sub New(ByVal sFieldName As String)
-            FieldName = sFieldName
-        End Sub
-        Public Property FieldName As String = ""
-        Public Property SortOrder As Integer
     End Class
 
     Public Class BandCollection
@@ -343,9 +302,6 @@ Namespace DevExpress.XtraReports.UI
                 Return Me.FirstOrDefault(Function(b) String.Equals(b.Name, sName, StringComparison.OrdinalIgnoreCase))
             End Get
         End Property
-        Public Function GetBandByType(ByVal t As Type) As Band
-            Return Me.FirstOrDefault(Function(b) t.IsInstanceOfType(b))
-        End Function
         Protected Overrides Sub InsertItem(index As Integer, item As Band)
             item.Parent = _owner
             MyBase.InsertItem(index, item)
@@ -358,8 +314,6 @@ Namespace DevExpress.XtraReports.UI
         Private ReadOnly _bands As BandCollection
         Private ReadOnly _ps As New PrintingSystem
         Private ReadOnly _parameters As New ParameterCollection
-        Public Event DataSourceDemanded As EventHandler
-        Public Event ParametersRequestBeforeShow As EventHandler
 
         Public Sub New()
             _bands = New BandCollection(Me)
@@ -401,21 +355,14 @@ Namespace DevExpress.XtraReports.UI
         Public Property FilterString As String = ""
         Public Property Landscape As Boolean
         Public Property Margins As New Printing.Margins(100, 100, 100, 100)
-        Public Property PaperKind As Printing.PaperKind = Printing.PaperKind.A4
-        Public Property PageWidth As Integer = 827
-        Public Property PageHeight As Integer = 1169
         Public Property ReportUnit As ReportUnit
         Public Property PrinterName As String = ""
         Public Property RequestParameters As Boolean = True
         Public Property ShowPrintMarginsWarning As Boolean = True
         Public Property ShowPrintStatusDialog As Boolean = True
-        Public Property ShowPreviewMarginLines As Boolean = True
         Public Property DisplayName As String = ""
         Public Property Version As String = ""
-        Public Property ScriptLanguage As Integer
-        Public Property ScriptsSource As String = ""
         Public Property DrawWatermark As Boolean = True
-        Public Property SnapGridSize As Single
 
         ''' <summary>Lays the report's texts onto a page (and a line per data row for each detail band).</summary>
         Public Sub CreateDocument()
@@ -559,7 +506,7 @@ Namespace DevExpress.XtraReports.UI
         Public Sub Print(ByVal sPrinterName As String)
             PrinterName = sPrinterName : Print()
         End Sub
-        Public Sub ShowPreview()
+        Friend Sub ShowPreview()
             EnsureDocument()
         End Sub
         Public Function ShowPreviewDialog() As DialogResult
@@ -571,17 +518,10 @@ Namespace DevExpress.XtraReports.UI
         End Sub
         Public Sub LoadLayout(ByVal stream As IO.Stream)
         End Sub
-        Public Sub LoadLayoutFromXml(ByVal stream As IO.Stream)
+        Friend Sub SaveLayout(ByVal sPath As String)
         End Sub
-        Public Sub SaveLayout(ByVal sPath As String)
+        Friend Sub SaveLayout(ByVal stream As IO.Stream)
         End Sub
-        Public Sub SaveLayout(ByVal stream As IO.Stream)
-        End Sub
-        Public Sub SaveLayoutToXml(ByVal stream As IO.Stream)
-        End Sub
-        Public Shared Function FromFile(ByVal sPath As String, ByVal bLoadState As Boolean) As XtraReport
-            Return New XtraReport With {.Name = IO.Path.GetFileNameWithoutExtension(sPath)}
-        End Function
         Public Shared Function FromStream(ByVal stream As IO.Stream, ByVal bLoadState As Boolean) As XtraReport
             Return New XtraReport
         End Function
@@ -622,7 +562,7 @@ Namespace DevExpress.XtraReports.UI
                 Return PreviewForm
             End Get
         End Property
-        Public Property AutoShowParametersPanel As Boolean = True
+        Friend Property AutoShowParametersPanel As Boolean = True
         Public Property PrinterSettings As New Printing.PrinterSettings
 
         Public Sub Print()
@@ -635,7 +575,7 @@ Namespace DevExpress.XtraReports.UI
             _report.Print()
             Return True
         End Function
-        Public Sub ShowPreview()
+        Friend Sub ShowPreview()
             _report.ShowPreview()
         End Sub
         Public Sub ShowPreviewDialog()
@@ -647,7 +587,7 @@ Namespace DevExpress.XtraReports.UI
         Public Sub ShowRibbonPreviewDialog()
             _report.ShowPreviewDialog()
         End Sub
-        Public Sub ClosePreview()
+        Friend Sub ClosePreview()
         End Sub
         Public Sub Dispose() Implements IDisposable.Dispose
             If _preview IsNot Nothing Then _preview.Dispose()
@@ -690,8 +630,6 @@ Namespace DevExpress.XtraReports.Parameters
         Public Property Value As Object
         Public Property Type As Type = GetType(String)
         Public Property Visible As Boolean = True
-        Public Property MultiValue As Boolean
-        Public Property AllowNull As Boolean
     End Class
 
     Public Class ParameterCollection

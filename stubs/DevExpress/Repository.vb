@@ -17,7 +17,7 @@ Namespace DevExpress.XtraEditors.Mask
         TimeSpan = 8
     End Enum
 
-    Public Enum AutoCompleteType
+    Friend Enum AutoCompleteType
         [Default] = 0
         None = 1
         Strong = 2
@@ -47,13 +47,8 @@ Namespace DevExpress.XtraEditors.Mask
         End Property
         Public Property UseMaskAsDisplayFormat As Boolean
         Public Property PlaceHolder As Char = "_"c
-        Public Property SaveLiteral As Boolean = True
-        Public Property ShowPlaceHolders As Boolean = True
-        Public Property IgnoreMaskBlank As Boolean = True
-        Public Property BeepOnError As Boolean
-        Public Property AutoComplete As AutoCompleteType
+        Friend Property AutoComplete As AutoCompleteType
         Public Property Culture As Globalization.CultureInfo
-
 
         ''' <summary>True when the typed character may stand in the text under this mask.</summary>
         Friend Function AllowsChar(ByVal c As Char) As Boolean
@@ -133,13 +128,6 @@ Namespace DevExpress.XtraEditors.Controls
         SvgLock = 13
     End Enum
 
-    Public Enum CheckStyles
-        Standard = 0
-        Radio = 1
-        Style1 = 2
-        UserDefined = 3
-    End Enum
-
     Public Enum BorderStyles
         [Default] = 0
         NoBorder = 1
@@ -166,15 +154,7 @@ Namespace DevExpress.XtraEditors.Controls
         Squeeze = 5
     End Enum
 
-    Public Enum PopupBorderStyles
-        [Default] = 0
-        NoBorder = 1
-        Simple = 2
-        Flat = 3
-        Style3D = 4
-    End Enum
-
-    Public Enum ShowDropDown
+    Friend Enum ShowDropDown
         Never = 0
         SingleClick = 1
         DoubleClick = 2
@@ -191,9 +171,7 @@ Namespace DevExpress.XtraEditors.Controls
                 _style = value : RaiseEvent Changed(Me, EventArgs.Empty)
             End Set
         End Property
-        Public Property SvgColorChecked As Color
-        Public Property SvgColorUnchecked As Color
-        Public Property SvgImageSize As Size
+        Friend Property SvgImageSize As Size
         Friend ReadOnly Property IsRadio As Boolean
             Get
                 Return _style = CheckBoxStyle.Radio OrElse _style = CheckBoxStyle.SvgRadio1 OrElse _style = CheckBoxStyle.SvgRadio2 OrElse _style = CheckBoxStyle.SvgRadioButton1
@@ -274,11 +252,10 @@ Namespace DevExpress.XtraEditors.Controls
         End Property
         Public ReadOnly Property Appearance As New AppearanceObject
         Public Property Width As Integer = -1
-        Public Property IsLeft As Boolean
+        Friend Property IsLeft As Boolean
         Public Property ToolTip As String = ""
         Public Property Tag As Object
         Public Property Shortcut As Object
-        Public Property IsDefaultButton As Boolean
         Public Property Index As Integer
 
         ''' <summary>The text a plain button shows for this kind.</summary>
@@ -302,7 +279,7 @@ Namespace DevExpress.XtraEditors.Controls
 
     Public Class EditorButtonCollection
         Inherits ObjectModel.Collection(Of EditorButton)
-        Public Event CollectionChanged As EventHandler
+        Friend Event CollectionChanged As EventHandler
         ''' <summary>True while the collection holds only the buttons the editor made itself.</summary>
         Friend DefaultsOnly As Boolean
         ''' <summary>Adds the buttons; the editor's own default buttons give way to the ones a designer lists.</summary>
@@ -344,21 +321,18 @@ Namespace DevExpress.XtraEditors.Controls
         Private Sub OnItemChanged(sender As Object, e As EventArgs)
             RaiseEvent CollectionChanged(Me, EventArgs.Empty)
         End Sub
-        Public Function VisibleCount() As Integer
-            Return Enumerable.Count(Me, Function(b) b.Visible)
-        End Function
     End Class
 
-    Public Class ButtonPressedEventArgs
+    Friend Class ButtonPressedEventArgs
         Inherits EventArgs
         Public Sub New(ByVal btn As EditorButton)
             Button = btn
         End Sub
         Public ReadOnly Property Button As EditorButton
     End Class
-    Public Delegate Sub ButtonPressedEventHandler(ByVal sender As Object, ByVal e As ButtonPressedEventArgs)
+    Friend Delegate Sub ButtonPressedEventHandler(ByVal sender As Object, ByVal e As ButtonPressedEventArgs)
 
-    Public Class ChangingEventArgs
+    Friend Class ChangingEventArgs
         Inherits CancelEventArgs
         Public Sub New(ByVal oldVal As Object, ByVal newVal As Object)
             OldValue = oldVal : NewValue = newVal
@@ -366,19 +340,9 @@ Namespace DevExpress.XtraEditors.Controls
         Public ReadOnly Property OldValue As Object
         Public Property NewValue As Object
     End Class
-    Public Delegate Sub ChangingEventHandler(ByVal sender As Object, ByVal e As ChangingEventArgs)
+    Friend Delegate Sub ChangingEventHandler(ByVal sender As Object, ByVal e As ChangingEventArgs)
 
-    Public Class ConvertEditValueEventArgs
-        Inherits EventArgs
-        Public Sub New(ByVal val As Object)
-            Value = val
-        End Sub
-        Public Property Value As Object
-        Public Property Handled As Boolean
-    End Class
-    Public Delegate Sub ConvertEditValueEventHandler(ByVal sender As Object, ByVal e As ConvertEditValueEventArgs)
-
-    Public Class CustomDisplayTextEventArgs
+    Friend Class CustomDisplayTextEventArgs
         Inherits EventArgs
         Public Sub New(ByVal val As Object, ByVal sText As String)
             Value = val : DisplayText = sText
@@ -386,15 +350,15 @@ Namespace DevExpress.XtraEditors.Controls
         Public ReadOnly Property Value As Object
         Public Property DisplayText As String
     End Class
-    Public Delegate Sub CustomDisplayTextEventHandler(ByVal sender As Object, ByVal e As CustomDisplayTextEventArgs)
+    Friend Delegate Sub CustomDisplayTextEventHandler(ByVal sender As Object, ByVal e As CustomDisplayTextEventArgs)
 
     Public Class ClosedEventArgs
         Inherits EventArgs
-        Public Property CloseMode As PopupCloseMode
+        Friend Property CloseMode As PopupCloseMode
     End Class
     Public Delegate Sub ClosedEventHandler(ByVal sender As Object, ByVal e As ClosedEventArgs)
 
-    Public Enum PopupCloseMode
+    Friend Enum PopupCloseMode
         Normal = 0
         Cancel = 1
         Immediate = 2
@@ -405,7 +369,7 @@ Namespace DevExpress.XtraEditors.Controls
     ''' <summary>Items of a ComboBoxEdit (a CollectionBase, as callers cast it).</summary>
     Public Class ComboBoxItemCollection
         Inherits CollectionBase
-        Public Event CollectionChanged As EventHandler
+        Friend Event CollectionChanged As EventHandler
         Private _update As Integer
         Public Function Add(ByVal item As Object) As Integer
             Return List.Add(item)
@@ -513,7 +477,7 @@ Namespace DevExpress.XtraEditors.Controls
 
     Public Class CheckedListBoxItemCollection
         Inherits ObjectModel.Collection(Of CheckedListBoxItem)
-        Public Event CollectionChanged As EventHandler
+        Friend Event CollectionChanged As EventHandler
         Public Overloads Sub Add(ByVal oValue As Object)
             If TypeOf oValue Is CheckedListBoxItem Then MyBase.Add(CType(oValue, CheckedListBoxItem)) Else MyBase.Add(New CheckedListBoxItem(oValue))
         End Sub
@@ -609,20 +573,14 @@ Namespace DevExpress.XtraEditors.Repository
 
         Public Property Name As String = ""
         Public Property Tag As Object
-        Public Property AutoHeight As Boolean = True
-        Public Property AllowFocused As Boolean = True
         Public Property BorderStyle As BorderStyles
         Public Property NullText As String = ""
         Public Property ExportMode As Integer
-        Public Property EditValueChangedFiringMode As Integer
         Public ReadOnly Property DisplayFormat As New FormatInfo
         Public ReadOnly Property EditFormat As New FormatInfo
-        Public ReadOnly Property AppearanceDisabled As New AppearanceObject
-        Public ReadOnly Property AppearanceFocused As New AppearanceObject
-        Public ReadOnly Property AppearanceReadOnly As New AppearanceObject
-        Public ReadOnly Property AppearanceDropDown As New AppearanceObject
+        Friend ReadOnly Property AppearanceDisabled As New AppearanceObject
         Public ReadOnly Property LookAndFeel As New DevExpress.LookAndFeel.UserLookAndFeel
-        Public Property OwnerEdit As Control
+        Friend Property OwnerEdit As Control
 
         Public ReadOnly Property Appearance As AppearanceObject
             Get
@@ -639,27 +597,16 @@ Namespace DevExpress.XtraEditors.Repository
         End Property
 
         ''' <summary>Raised when a grid cell's editor of this item changes its value.</summary>
-        Public Event EditValueChanged As EventHandler
-        Public Event EditValueChanging As ChangingEventHandler
+        Friend Event EditValueChanged As EventHandler
+        Friend Event EditValueChanging As ChangingEventHandler
         Public Event Validating As CancelEventHandler
         Public Event KeyDown As KeyEventHandler
-        Public Event KeyPress As KeyPressEventHandler
+        Friend Event KeyPress As KeyPressEventHandler
         Public Event Click As EventHandler
-        Public Event CustomDisplayText As CustomDisplayTextEventHandler
+        Friend Event CustomDisplayText As CustomDisplayTextEventHandler
 
         Friend Sub RaiseEditValueChanged(ByVal sender As Object)
             RaiseEvent EditValueChanged(sender, EventArgs.Empty)
-        End Sub
-        Friend Sub RaiseClick(ByVal sender As Object)
-            RaiseEvent Click(sender, EventArgs.Empty)
-        End Sub
-        Friend Function RaiseEditValueChanging(ByVal sender As Object, ByVal oOld As Object, ByVal oNew As Object) As Boolean
-            Dim e As New ChangingEventArgs(oOld, oNew)
-            RaiseEvent EditValueChanging(sender, e)
-            Return Not e.Cancel
-        End Function
-        Friend Sub RaiseKeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
-            RaiseEvent KeyDown(sender, e)
         End Sub
         Friend Sub RaiseKeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs)
             RaiseEvent KeyPress(sender, e)
@@ -684,7 +631,7 @@ Namespace DevExpress.XtraEditors.Repository
         Public Sub EndInit() Implements ISupportInitialize.EndInit
             EndUpdate()
         End Sub
-        Protected Sub OnChanged()
+        Friend Sub OnChanged()
             If _suspend = 0 Then RaiseEvent PropertiesChanged(Me, EventArgs.Empty)
         End Sub
         Public Overridable Sub Assign(ByVal item As RepositoryItem)
@@ -744,7 +691,7 @@ Namespace DevExpress.XtraEditors.Repository
                 _sysPassword = value : OnChanged()
             End Set
         End Property
-        Public Property CharacterCasing As CharacterCasing
+        Friend Property CharacterCasing As CharacterCasing
             Get
                 Return _casing
             End Get
@@ -752,12 +699,7 @@ Namespace DevExpress.XtraEditors.Repository
                 _casing = value : OnChanged()
             End Set
         End Property
-        Public Property NullValuePrompt As String = ""
-        Public Property NullValuePromptShowForEmptyValue As Boolean
-        Public Property ValidateOnEnterKey As Boolean
         Public Property HideSelection As Boolean = True
-        Public Property AllowNullInput As DefaultBoolean = DefaultBoolean.Default
-        Public Property ContextImage As Image
     End Class
 
     Public Class RepositoryItemMemoEdit
@@ -780,16 +722,14 @@ Namespace DevExpress.XtraEditors.Repository
                 _wrap = value : OnChanged()
             End Set
         End Property
-        Public Property AcceptsTab As Boolean
-        Public Property AcceptsReturn As Boolean = True
     End Class
 
     Public Class RepositoryItemButtonEdit
         Inherits RepositoryItemTextEdit
         Private ReadOnly _buttons As New EditorButtonCollection
         Private _style As TextEditStyles = TextEditStyles.Standard
-        Public Event ButtonClick As ButtonPressedEventHandler
-        Public Event ButtonPressed As ButtonPressedEventHandler
+        Friend Event ButtonClick As ButtonPressedEventHandler
+        Friend Event ButtonPressed As ButtonPressedEventHandler
 
         Public Sub New()
             _buttons.Add(New EditorButton(DefaultButtonKind))
@@ -814,7 +754,6 @@ Namespace DevExpress.XtraEditors.Repository
                 _style = value : OnChanged()
             End Set
         End Property
-        Public Property ButtonsStyle As BorderStyles
         Friend Sub RaiseButtonClick(ByVal sender As Object, ByVal btn As EditorButton)
             RaiseEvent ButtonPressed(sender, New ButtonPressedEventArgs(btn))
             RaiseEvent ButtonClick(sender, New ButtonPressedEventArgs(btn))
@@ -828,20 +767,13 @@ Namespace DevExpress.XtraEditors.Repository
                 Return ButtonPredefines.Combo
             End Get
         End Property
-        Public Property PopupSizeable As Boolean
-        Public Property PopupFormMinSize As Size
-        Public Property PopupFormSize As Size
-        Public Property ShowPopupShadow As Boolean
-        Public Property PopupBorderStyle As PopupBorderStyles
-        Public Property CloseUpKey As Object
-        Public Property ShowDropDown As ShowDropDown = ShowDropDown.SingleClick
-        Public Property ImmediatePopup As Boolean
+        Friend Property ShowDropDown As ShowDropDown = ShowDropDown.SingleClick
     End Class
 
     Public Class RepositoryItemComboBox
         Inherits RepositoryItemPopupBase
         Private ReadOnly _items As New ComboBoxItemCollection
-        Public Event SelectedIndexChanged As EventHandler
+        Friend Event SelectedIndexChanged As EventHandler
         Public Sub New()
             AddHandler _items.CollectionChanged, Sub() OnChanged()
         End Sub
@@ -852,10 +784,7 @@ Namespace DevExpress.XtraEditors.Repository
         End Property
         Public Property DropDownRows As Integer = 7
         Public Property Sorted As Boolean
-        Public Property CycleOnDblClick As Boolean = True
-        Public Property UseCtrlScroll As Boolean
-        Public Property HighlightedItemStyle As Integer
-        Public Property AutoComplete As Boolean = True
+        Friend Property AutoComplete As Boolean = True
         Friend Sub RaiseSelectedIndexChanged(ByVal sender As Object)
             RaiseEvent SelectedIndexChanged(sender, EventArgs.Empty)
         End Sub
@@ -881,21 +810,6 @@ Namespace DevExpress.XtraEditors.Repository
                 MaxValue = value
             End Set
         End Property
-        Public Property MinDate As DateTime
-            Get
-                Return MinValue
-            End Get
-            Set(value As DateTime)
-                MinValue = value
-            End Set
-        End Property
-        Public Property CalendarTimeEditing As DefaultBoolean = DefaultBoolean.Default
-        Public Property VistaDisplayMode As DefaultBoolean = DefaultBoolean.Default
-        Public Property VistaEditTime As DefaultBoolean = DefaultBoolean.Default
-        Public Property ShowClear As Boolean = True
-        Public Property ShowToday As Boolean = True
-        Public Property CalendarView As Integer
-        Public Property DateTimeChangingMode As Integer
         Public ReadOnly Property CalendarTimeProperties As New RepositoryItemTimeEdit
         Friend Function FormatString() As String
             If Mask.UseMaskAsDisplayFormat AndAlso Mask.EditMask <> "" Then Return Mask.EditMask
@@ -912,8 +826,6 @@ Namespace DevExpress.XtraEditors.Repository
                 Return ButtonPredefines.SpinUp
             End Get
         End Property
-        Public Property TimeEditStyle As Integer
-        Public Property IsMetric As Boolean
         Friend Function FormatString() As String
             If Mask.EditMask <> "" Then Return Mask.EditMask
             If DisplayFormat.FormatString <> "" Then Return DisplayFormat.FormatString
@@ -951,12 +863,7 @@ Namespace DevExpress.XtraEditors.Repository
             End Set
         End Property
         Public Property ShowFooter As Boolean
-        Public Property ShowHeader As Boolean = True
-        Public Property ShowLines As Boolean = True
-        Public Property SearchMode As Integer
-        Public Property BestFitMode As Integer
         Public Property DropDownRows As Integer = 7
-        Public Property AutoSearchColumnIndex As Integer
 
         ''' <summary>The rows of the data source as a list.</summary>
         Friend Function GetRows() As IList
@@ -986,7 +893,7 @@ Namespace DevExpress.XtraEditors.Repository
             If pd IsNot Nothing Then Return pd.GetValue(row)
             Return Nothing
         End Function
-        Public Function GetDataSourceValue(ByVal sFieldName As String, ByVal iRowIndex As Integer) As Object
+        Friend Function GetDataSourceValue(ByVal sFieldName As String, ByVal iRowIndex As Integer) As Object
             Dim rows = GetRows()
             If iRowIndex < 0 OrElse iRowIndex >= rows.Count Then Return Nothing
             Return GetField(rows(iRowIndex), sFieldName)
@@ -998,15 +905,10 @@ Namespace DevExpress.XtraEditors.Repository
             Next
             Return -1
         End Function
-        Public Function GetDisplayValueByKeyValue(ByVal oKey As Object) As Object
+        Friend Function GetDisplayValueByKeyValue(ByVal oKey As Object) As Object
             Dim i = GetDataSourceRowIndex(ValueMember, oKey)
             If i < 0 Then Return Nothing
             Return GetDataSourceValue(DisplayMember, i)
-        End Function
-        Public Function GetKeyValueByDisplayText(ByVal sText As String) As Object
-            Dim i = GetDataSourceRowIndex(DisplayMember, sText)
-            If i < 0 Then Return Nothing
-            Return GetDataSourceValue(ValueMember, i)
         End Function
         Friend Shared Function ValuesEqual(ByVal a As Object, ByVal b As Object) As Boolean
             If a Is Nothing OrElse IsDBNull(a) Then Return b Is Nothing OrElse IsDBNull(b)
@@ -1020,7 +922,7 @@ Namespace DevExpress.XtraEditors.Repository
     Public Class RepositoryItemLookUpEdit
         Inherits RepositoryItemLookUpEditBase
         Public ReadOnly Property Columns As New LookUpColumnInfoCollection
-        Public Sub PopulateColumns()
+        Friend Sub PopulateColumns()
             Columns.Clear()
             Dim rows = GetRows()
             If TypeOf rows Is DataView Then
@@ -1044,17 +946,12 @@ Namespace DevExpress.XtraEditors.Repository
                 Return _items
             End Get
         End Property
-        Public Property SeparatorChar As Char = ","c
-        Public Property SelectAllItemVisible As Boolean = True
-        Public Property SelectAllItemCaption As String = "(Select All)"
+        Friend Property SeparatorChar As Char = ","c
         Public Property DropDownRows As Integer = 7
         Public Property DataSource As Object
         Public Property DisplayMember As String = ""
         Public Property ValueMember As String = ""
-        Public Property AllowMultiSelect As Boolean
         Public Property EditValueType As EditValueTypeCollection = EditValueTypeCollection.CSV
-        Public Sub SetFlags(ByVal t As Type)
-        End Sub
         ''' <summary>Fills Items from DataSource, DisplayMember and ValueMember.</summary>
         Friend Sub SyncItemsFromDataSource()
             If DataSource Is Nothing Then Exit Sub
@@ -1092,15 +989,7 @@ Namespace DevExpress.XtraEditors.Repository
                 Return _cbOptions
             End Get
         End Property
-        Public Property CheckStyle As CheckStyles
-            Get
-                Return If(_cbOptions.IsRadio, CheckStyles.Radio, CheckStyles.Standard)
-            End Get
-            Set(value As CheckStyles)
-                _cbOptions.Style = If(value = CheckStyles.Radio, CheckBoxStyle.Radio, CheckBoxStyle.Default)
-            End Set
-        End Property
-        Public Property RadioGroupIndex As Integer
+        Friend Property RadioGroupIndex As Integer
             Get
                 Return _radioIndex
             End Get
@@ -1119,8 +1008,6 @@ Namespace DevExpress.XtraEditors.Repository
         Public Property AllowGrayed As Boolean
         Public Property GlyphAlignment As HorzAlignment
         Public Property GlyphVerticalAlignment As VertAlignment
-        Public Property FullFocusRect As Boolean
-        Public Property NullStyle As Integer
         Public Property ImageOptions As New ImageOptions
     End Class
 
@@ -1135,12 +1022,6 @@ Namespace DevExpress.XtraEditors.Repository
                 _mode = value : OnChanged()
             End Set
         End Property
-        Public Property ShowMenu As Boolean = True
-        Public Property PictureAlignment As ContentAlignment = ContentAlignment.MiddleCenter
-        Public Property ZoomAccelerationFactor As Double = 1
-        Public Property ShowZoomSubMenu As DefaultBoolean
-        Public Property ShowCameraMenuItem As Integer
-        Public Property PictureStoreMode As Integer
     End Class
 
     Public Class RepositoryItemProgressBar
@@ -1170,12 +1051,6 @@ Namespace DevExpress.XtraEditors.Repository
                 _step = value : OnChanged()
             End Set
         End Property
-        Public Property ShowTitle As Boolean
-        Public Property PercentView As Boolean = True
-        Public Property ProgressViewStyle As Integer
-        Public Property ProgressKind As Integer
-        Public Property StartColor As Color
-        Public Property EndColor As Color
     End Class
 
     ''' <summary>The grid's list of in-place editors (GridControl.RepositoryItems).</summary>

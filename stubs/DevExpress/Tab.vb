@@ -3,86 +3,27 @@ Imports DevExpress.Utils
 
 Namespace DevExpress.XtraTab
 
-    Public Enum TabHeaderLocation
-        Top = 0
-        Bottom = 1
-        Left = 2
-        Right = 3
-    End Enum
-
-    Public Enum TabPageImagePosition
-        Near = 0
-        Center = 1
-        Far = 2
-        None = 3
-    End Enum
-
-    Public Class TabPageChangedEventArgs
+    Friend Class TabPageChangedEventArgs
         Inherits EventArgs
         Public Sub New(ByVal prev As XtraTabPage, ByVal page As XtraTabPage)
             PrevPage = prev : Me.Page = page
         End Sub
-        Public ReadOnly Property PrevPage As XtraTabPage
+        Friend ReadOnly Property PrevPage As XtraTabPage
         Public ReadOnly Property Page As XtraTabPage
     End Class
-    Public Delegate Sub TabPageChangedEventHandler(ByVal sender As Object, ByVal e As TabPageChangedEventArgs)
-
-    Public Class TabPageChangingEventArgs
-        Inherits TabPageChangedEventArgs
-        Public Sub New(ByVal prev As XtraTabPage, ByVal page As XtraTabPage)
-            MyBase.New(prev, page)
-        End Sub
-        Public Property Cancel As Boolean
-    End Class
-    Public Delegate Sub TabPageChangingEventHandler(ByVal sender As Object, ByVal e As TabPageChangingEventArgs)
+    Friend Delegate Sub TabPageChangedEventHandler(ByVal sender As Object, ByVal e As TabPageChangedEventArgs)
 
     ''' <summary>Tab pages; SelectedTabPage and SelectedPageChanged as the callers use them.</summary>
     Public Class XtraTabControl
         Inherits TabControl
         Implements ISupportInitialize
         Private _prev As XtraTabPage
-        Private _headerLocation As TabHeaderLocation
-        Private _showHeader As DefaultBoolean = DefaultBoolean.Default
-        Public Event SelectedPageChanged As TabPageChangedEventHandler
-        Public Event SelectedPageChanging As TabPageChangingEventHandler
+        Friend Event SelectedPageChanged As TabPageChangedEventHandler
 
-        Public ReadOnly Property AppearancePage As New TabPageAppearance
         Public Shadows ReadOnly Property Appearance As New AppearanceObject
         Public ReadOnly Property LookAndFeel As New DevExpress.LookAndFeel.UserLookAndFeel
-        Public Property HeaderAutoFill As DefaultBoolean
-        Public Property ClosePageButtonShowMode As Integer
         Public Property BorderStyle As DevExpress.XtraEditors.Controls.BorderStyles
-        Public Property BorderStylePage As DevExpress.XtraEditors.Controls.BorderStyles
-        Public Property PageImagePosition As TabPageImagePosition
         Public Property Images As Object
-
-        Public Property HeaderLocation As TabHeaderLocation
-            Get
-                Return _headerLocation
-            End Get
-            Set(value As TabHeaderLocation)
-                _headerLocation = value
-                Alignment = CType(CInt(value), TabAlignment)
-            End Set
-        End Property
-
-        ''' <summary>False hides the tab headers (the pages are switched from code).</summary>
-        Public Property ShowTabHeader As DefaultBoolean
-            Get
-                Return _showHeader
-            End Get
-            Set(value As DefaultBoolean)
-                _showHeader = value
-                If value = DefaultBoolean.False Then
-                    MyBase.Appearance = TabAppearance.FlatButtons
-                    ItemSize = New Size(0, 1)
-                    SizeMode = TabSizeMode.Fixed
-                Else
-                    MyBase.Appearance = TabAppearance.Normal
-                    SizeMode = TabSizeMode.Normal
-                End If
-            End Set
-        End Property
 
         Public Property SelectedTabPage As XtraTabPage
             Get
@@ -92,22 +33,6 @@ Namespace DevExpress.XtraTab
                 SelectedTab = value
             End Set
         End Property
-
-        Public Property SelectedTabPageIndex As Integer
-            Get
-                Return SelectedIndex
-            End Get
-            Set(value As Integer)
-                SelectedIndex = value
-            End Set
-        End Property
-
-        Protected Overrides Sub OnSelecting(e As TabControlCancelEventArgs)
-            MyBase.OnSelecting(e)
-            Dim ce As New TabPageChangingEventArgs(SelectedTabPage, TryCast(e.TabPage, XtraTabPage))
-            RaiseEvent SelectedPageChanging(Me, ce)
-            If ce.Cancel Then e.Cancel = True
-        End Sub
 
         Protected Overrides Sub OnSelectedIndexChanged(e As EventArgs)
             MyBase.OnSelectedIndexChanged(e)
@@ -132,10 +57,6 @@ Namespace DevExpress.XtraTab
 
     Public Class TabPageAppearance
         Public ReadOnly Property Header As New AppearanceObject
-        Public ReadOnly Property HeaderActive As New AppearanceObject
-        Public ReadOnly Property HeaderDisabled As New AppearanceObject
-        Public ReadOnly Property HeaderHotTracked As New AppearanceObject
-        Public ReadOnly Property PageClient As New AppearanceObject
     End Class
 
     ''' <summary>A tab page; PageVisible False takes it out of its tab control until it is shown again.</summary>
@@ -153,18 +74,9 @@ Namespace DevExpress.XtraTab
 
         Public ReadOnly Property Appearance As New TabPageAppearance
         Public ReadOnly Property ImageOptions As New ImageOptions
-        Public Property PageEnabled As Boolean
-            Get
-                Return Enabled
-            End Get
-            Set(value As Boolean)
-                Enabled = value
-            End Set
-        End Property
-        Public Property TabPageWidth As Integer
         Public Property Tooltip As String
 
-        Public Property PageVisible As Boolean
+        Friend Property PageVisible As Boolean
             Get
                 Return _pageVisible
             End Get

@@ -41,8 +41,8 @@ Namespace DevExpress.XtraTreeList
         Public Property HitInfoType As HitInfoType = HitInfoType.None
         Public Property Node As TreeListNode
         Public Property Column As TreeListColumn
-        Public Property MousePoint As Point
-        Public ReadOnly Property InRow As Boolean
+        Friend Property MousePoint As Point
+        Friend ReadOnly Property InRow As Boolean
             Get
                 Return Node IsNot Nothing
             End Get
@@ -67,23 +67,20 @@ Namespace DevExpress.XtraTreeList
         Inherits NodeEventArgs
         Public Sub New(ByVal oOld As TreeListNode, ByVal oNode As TreeListNode)
             MyBase.New(oNode)
-            OldNode = oOld
         End Sub
-        Public ReadOnly Property OldNode As TreeListNode
     End Class
     Public Delegate Sub FocusedNodeChangedEventHandler(ByVal sender As Object, ByVal e As FocusedNodeChangedEventArgs)
 
-    Public Class CheckNodeEventArgs
+    Friend Class CheckNodeEventArgs
         Inherits NodeEventArgs
         Public Sub New(ByVal oNode As TreeListNode, ByVal ePrev As CheckState, ByVal eState As CheckState)
             MyBase.New(oNode)
             PrevState = ePrev : State = eState
         End Sub
-        Public ReadOnly Property PrevState As CheckState
+        Friend ReadOnly Property PrevState As CheckState
         Public Property State As CheckState
-        Public Property CanCheck As Boolean = True
+        Friend Property CanCheck As Boolean = True
     End Class
-    Public Delegate Sub CheckNodeEventHandler(ByVal sender As Object, ByVal e As CheckNodeEventArgs)
 
     Public Class BeforeExpandEventArgs
         Inherits NodeEventArgs
@@ -94,14 +91,14 @@ Namespace DevExpress.XtraTreeList
     End Class
     Public Delegate Sub BeforeExpandEventHandler(ByVal sender As Object, ByVal e As BeforeExpandEventArgs)
 
-    Public Class BeforeCollapseEventArgs
+    Friend Class BeforeCollapseEventArgs
         Inherits NodeEventArgs
         Public Sub New(ByVal oNode As TreeListNode)
             MyBase.New(oNode)
         End Sub
-        Public Property CanCollapse As Boolean = True
+        Friend Property CanCollapse As Boolean = True
     End Class
-    Public Delegate Sub BeforeCollapseEventHandler(ByVal sender As Object, ByVal e As BeforeCollapseEventArgs)
+    Friend Delegate Sub BeforeCollapseEventHandler(ByVal sender As Object, ByVal e As BeforeCollapseEventArgs)
 
     Public Class GetCustomNodeCellStyleEventArgs
         Inherits NodeEventArgs
@@ -148,20 +145,13 @@ Namespace DevExpress.XtraTreeList
         Public Property RootCheckBoxStyle As NodeCheckBoxStyle
         Public Property ShowColumns As Boolean = True
         Public Property ShowIndicator As Boolean = True
-        Public Property ShowHorzLines As Boolean = True
-        Public Property ShowVertLines As Boolean = True
-        Public Property ShowRoot As Boolean = True
-        Public Property ShowButtons As Boolean = True
-        Public Property ShowTreeLines As DefaultBoolean = DefaultBoolean.Default
-        Public Property AutoWidth As Boolean = True
-        Public Property ShowFocusedFrame As Boolean = True
-        Public Property ShowAutoFilterRow As Boolean
-        Public Property ShowSummaryFooter As Boolean
-        Public Property EnableAppearanceEvenRow As Boolean
-        Public Property EnableAppearanceOddRow As Boolean
-        Public Property FocusRectStyle As Integer
+        Friend Property AutoWidth As Boolean = True
+        Friend Property ShowAutoFilterRow As Boolean
+        Friend Property EnableAppearanceEvenRow As Boolean
+        Friend Property EnableAppearanceOddRow As Boolean
+        Friend Property FocusRectStyle As Integer
         Public Property ShowFilterPanelMode As Integer
-        Public Property AnimationType As Integer
+        Friend Property AnimationType As Integer
     End Class
 
     Public Class TreeListOptionsBehavior
@@ -175,39 +165,26 @@ Namespace DevExpress.XtraTreeList
                 _editable = value : Owner?.ApplyOptions()
             End Set
         End Property
-        Public Property AllowIndeterminateCheckState As Boolean
-        Public Property AllowRecursiveNodeChecking As Boolean
+        Friend Property AllowRecursiveNodeChecking As Boolean
         Public Property [ReadOnly] As Boolean
-        Public Property AutoPopulateColumns As Boolean = True
-        Public Property AllowExpandOnDblClick As Boolean = True
-        Public Property ImmediateEditor As Boolean = True
-        Public Property EnableFiltering As Boolean
-        Public Property AutoChangeParent As Boolean = True
-        Public Property CloseEditorOnLostFocus As Boolean = True
-        Public Property ExpandNodeOnDrag As Boolean = True
-        Public Property PopulateServiceColumns As Boolean
-        Public Property ShowEditorOnMouseUp As Boolean
-        Public Property AllowCopyToClipboard As Boolean = True
+        Friend Property AutoPopulateColumns As Boolean = True
         Public Property AllowQuickHideColumns As Boolean = True
-        Public Property AllowBoundCheckBoxesInVirtualMode As Boolean
     End Class
 
     Public Class TreeListOptionsSelection
         Public Property MultiSelect As Boolean
         Public Property EnableAppearanceFocusedCell As Boolean = True
         Public Property EnableAppearanceFocusedRow As Boolean = True
-        Public Property InvertSelection As Boolean
-        Public Property UseIndicatorForSelection As Boolean
-        Public Property SelectNodesOnRightClick As Boolean
+        Friend Property InvertSelection As Boolean
+        Friend Property UseIndicatorForSelection As Boolean
         Public Property MultiSelectMode As Integer
     End Class
 
     Public Class TreeListOptionsMenu
-        Public Property EnableColumnMenu As Boolean = True
-        Public Property EnableFooterMenu As Boolean = True
+        Friend Property EnableColumnMenu As Boolean = True
+        Friend Property EnableFooterMenu As Boolean = True
         Public Property ShowExpandCollapseItems As Boolean = True
-        Public Property ShowAutoFilterRowItem As Boolean = True
-        Public Property EnableNodeMenu As Boolean = True
+        Friend Property ShowAutoFilterRowItem As Boolean = True
     End Class
 
     Public Class TreeListOptionsCustomization
@@ -216,26 +193,19 @@ Namespace DevExpress.XtraTreeList
         Public Property AllowColumnMoving As Boolean = True
         Public Property AllowColumnResizing As Boolean = True
         Public Property AllowQuickHideColumns As Boolean = True
-        Public Property AllowBandMoving As Boolean = True
-    End Class
-
-    Public Class TreeListOptionsDragAndDrop
-        Public Property DragNodesMode As Integer
-        Public Property AcceptOuterNodes As Boolean
-        Public Property DropNodesMode As Integer
+        Friend Property AllowBandMoving As Boolean = True
     End Class
 
     Public Class TreeListAppearanceCollection
         Public ReadOnly Property Row As New AppearanceObject
-        Public ReadOnly Property FocusedRow As New AppearanceObject
-        Public ReadOnly Property FocusedCell As New AppearanceObject
+        Friend ReadOnly Property FocusedRow As New AppearanceObject
+        Friend ReadOnly Property FocusedCell As New AppearanceObject
         Public ReadOnly Property SelectedRow As New AppearanceObject
         Public ReadOnly Property HeaderPanel As New AppearanceObject
         Public ReadOnly Property Empty As New AppearanceObject
-        Public ReadOnly Property EvenRow As New AppearanceObject
-        Public ReadOnly Property OddRow As New AppearanceObject
-        Public ReadOnly Property HideSelectionRow As New AppearanceObject
-        Public ReadOnly Property TreeLine As New AppearanceObject
+        Friend ReadOnly Property EvenRow As New AppearanceObject
+        Friend ReadOnly Property OddRow As New AppearanceObject
+        Friend ReadOnly Property HideSelectionRow As New AppearanceObject
     End Class
 
     ''' <summary>A TreeView that does not toggle a node's check box itself (the TreeList does, with its events).</summary>
@@ -263,17 +233,14 @@ Namespace DevExpress.XtraTreeList
         Private _dataSource As Object
 
         Public Event FocusedNodeChanged As FocusedNodeChangedEventHandler
-        Public Event BeforeFocusNode As EventHandler
         Public Event AfterCheckNode As NodeEventHandler
-        Public Event BeforeCheckNode As CheckNodeEventHandler
-        Public Event AfterExpand As NodeEventHandler
-        Public Event AfterCollapse As NodeEventHandler
+        Friend Event AfterExpand As NodeEventHandler
+        Friend Event AfterCollapse As NodeEventHandler
         Public Event BeforeExpand As BeforeExpandEventHandler
-        Public Event BeforeCollapse As BeforeCollapseEventHandler
+        Friend Event BeforeCollapse As BeforeCollapseEventHandler
         Public Event NodeCellStyle As GetCustomNodeCellStyleEventHandler
         Public Event CellValueChanged As CellValueChangedEventHandler
-        Public Event NodeChanged As EventHandler
-        Public Event SelectionChanged As EventHandler
+        Friend Event SelectionChanged As EventHandler
 
         Public Sub New()
             _columns = New TreeListColumnCollection(Me)
@@ -356,16 +323,12 @@ Namespace DevExpress.XtraTreeList
         Public ReadOnly Property OptionsSelection As New TreeListOptionsSelection
         Public ReadOnly Property OptionsMenu As New TreeListOptionsMenu
         Public ReadOnly Property OptionsCustomization As New TreeListOptionsCustomization
-        Public ReadOnly Property OptionsDragAndDrop As New TreeListOptionsDragAndDrop
         Public ReadOnly Property Appearance As New TreeListAppearanceCollection
         Public ReadOnly Property LookAndFeel As New DevExpress.LookAndFeel.UserLookAndFeel
-        Public Property KeyFieldName As String = "ID"
+        Friend Property KeyFieldName As String = "ID"
         Public Property ParentFieldName As String = "ParentID"
-        Public Property ImageIndexFieldName As String = ""
-        Public Property RootValue As Object = 0
         Public Property RowHeight As Integer = -1
         Public Property ColumnPanelRowHeight As Integer = -1
-        Public Property BestFitVisibleOnly As Boolean
 
         Public Property TreeLevelWidth As Integer
             Get
@@ -386,15 +349,6 @@ Namespace DevExpress.XtraTreeList
             End Get
             Set(value As Object)
                 _stateImages = value : ApplyImages()
-            End Set
-        End Property
-        ''' <summary>Images shown before the nodes by ImageIndex/SelectImageIndex.</summary>
-        Public Property SelectImageList As Object
-            Get
-                Return _selectImages
-            End Get
-            Set(value As Object)
-                _selectImages = value : ApplyImages()
             End Set
         End Property
 
@@ -449,11 +403,6 @@ Namespace DevExpress.XtraTreeList
             End Get
         End Property
 
-        Public ReadOnly Property AllNodesCount As Integer
-            Get
-                Return GetAllNodes().Count
-            End Get
-        End Property
 #End Region
 
 #Region "nodes"
@@ -496,14 +445,6 @@ Namespace DevExpress.XtraTreeList
             Return n
         End Function
 
-        Public Sub DeleteNode(ByVal node As TreeListNode)
-            If node Is Nothing Then Exit Sub
-            node.Owner.Remove(node)
-        End Sub
-        Public Sub ClearNodes()
-            _nodes.Clear()
-        End Sub
-
         Public Function GetNodeIndex(ByVal node As TreeListNode) As Integer
             If node Is Nothing OrElse node.Owner Is Nothing Then Return -1
             Return node.Owner.IndexOf(node)
@@ -532,7 +473,7 @@ Namespace DevExpress.XtraTreeList
             Return True
         End Function
 
-        Public Function GetAllNodes() As List(Of TreeListNode)
+        Friend Function GetAllNodes() As List(Of TreeListNode)
             Dim lst As New List(Of TreeListNode)
             AddAll(_nodes, lst)
             Return lst
@@ -546,26 +487,8 @@ Namespace DevExpress.XtraTreeList
         Public Function FindNode(ByVal match As Predicate(Of TreeListNode)) As TreeListNode
             Return GetAllNodes().FirstOrDefault(Function(n) match(n))
         End Function
-        Public Function FindNodes(ByVal match As Predicate(Of TreeListNode)) As List(Of TreeListNode)
-            Return GetAllNodes().Where(Function(n) match(n)).ToList()
-        End Function
-        Public Function FindNodeByID(ByVal id As Integer) As TreeListNode
+        Friend Function FindNodeByID(ByVal id As Integer) As TreeListNode
             Return GetAllNodes().FirstOrDefault(Function(n) n.Id = id)
-        End Function
-        Public Function FindNodeByFieldValue(ByVal sFieldName As String, ByVal oValue As Object) As TreeListNode
-            Dim col = _columns.ColumnByFieldName(sFieldName)
-            If col Is Nothing Then Return Nothing
-            Return GetAllNodes().FirstOrDefault(Function(n) Object.Equals(n.GetValue(col), oValue) OrElse Convert.ToString(n.GetValue(col)) = Convert.ToString(oValue))
-        End Function
-        Public Function FindNodeByKeyID(ByVal oKey As Object) As TreeListNode
-            Return FindNodeByFieldValue(KeyFieldName, oKey)
-        End Function
-        Public Function GetNodeByVisibleIndex(ByVal index As Integer) As TreeListNode
-            Dim lst = GetAllNodes().Where(Function(n) n.IsVisibleInTree).ToList()
-            Return If(index >= 0 AndAlso index < lst.Count, lst(index), Nothing)
-        End Function
-        Public Function GetVisibleIndexByNode(ByVal node As TreeListNode) As Integer
-            Return GetAllNodes().Where(Function(n) n.IsVisibleInTree).ToList().IndexOf(node)
         End Function
 
         Public Sub ExpandAll()
@@ -584,30 +507,22 @@ Namespace DevExpress.XtraTreeList
             Next
             _syncing -= 1
         End Sub
-        Public Sub ExpandToLevel(ByVal iLevel As Integer)
-            For Each n In GetAllNodes()
-                n.Expanded = n.Level < iLevel
-            Next
-        End Sub
 
-        Public Sub CheckAll()
+        Friend Sub CheckAll()
             For Each n In GetAllNodes()
                 n.CheckState = CheckState.Checked
             Next
         End Sub
-        Public Sub UncheckAll()
+        Friend Sub UncheckAll()
             For Each n In GetAllNodes()
                 n.CheckState = CheckState.Unchecked
             Next
         End Sub
-        Public Function GetAllCheckedNodes() As List(Of TreeListNode)
-            Return GetAllNodes().Where(Function(n) n.Checked).ToList()
-        End Function
 
-        Public Sub SetNodeCheckState(ByVal node As TreeListNode, ByVal eState As CheckState)
+        Friend Sub SetNodeCheckState(ByVal node As TreeListNode, ByVal eState As CheckState)
             If node IsNot Nothing Then node.CheckState = eState
         End Sub
-        Public Sub SetNodeCheckState(ByVal node As TreeListNode, ByVal eState As CheckState, ByVal bRecursive As Boolean)
+        Friend Sub SetNodeCheckState(ByVal node As TreeListNode, ByVal eState As CheckState, ByVal bRecursive As Boolean)
             If node Is Nothing Then Exit Sub
             node.CheckState = eState
             If bRecursive Then
@@ -642,18 +557,12 @@ Namespace DevExpress.XtraTreeList
             _update = Math.Max(0, _update - 1)
             Tree.EndUpdate()
         End Sub
-        Public Sub BeginUnboundLoad()
-            BeginUpdate()
-        End Sub
-        Public Sub EndUnboundLoad()
-            EndUpdate()
-        End Sub
         Public Sub RefreshDataSource()
             LoadFromDataSource()
         End Sub
         Public Sub ForceInitialize()
         End Sub
-        Public Sub PostEditor()
+        Friend Sub PostEditor()
         End Sub
         Public Sub CloseEditor()
         End Sub
@@ -661,13 +570,10 @@ Namespace DevExpress.XtraTreeList
         End Sub
         Public Sub BestFitColumns()
         End Sub
-        Public Sub PopulateColumns()
+        Friend Sub PopulateColumns()
         End Sub
         Public Sub MoveFirst()
             If _nodes.Count > 0 Then FocusedNode = _nodes(0)
-        End Sub
-        Public Sub RefreshNode(ByVal node As TreeListNode)
-            If node IsNot Nothing Then node.UpdateTreeNode()
         End Sub
 
         Friend Sub RefreshAll()
@@ -749,7 +655,6 @@ Namespace DevExpress.XtraTreeList
             If Not _optionsBehavior.Editable AndAlso Not n.AllowCheck Then e.Cancel = True : Exit Sub
             Dim eNew = If(n.CheckState = CheckState.Checked, CheckState.Unchecked, CheckState.Checked)
             Dim ce As New CheckNodeEventArgs(n, n.CheckState, eNew)
-            RaiseEvent BeforeCheckNode(Me, ce)
             If Not ce.CanCheck Then e.Cancel = True : Exit Sub
             n.PendingState = ce.State
         End Sub
@@ -802,13 +707,12 @@ Namespace DevExpress.XtraTreeList.Columns
     Public Class TreeListOptionsColumn
         Public Property AllowEdit As Boolean = True
         Public Property [ReadOnly] As Boolean
-        Public Property AllowFocus As Boolean = True
+        Friend Property AllowFocus As Boolean = True
         Public Property AllowSort As Boolean = True
-        Public Property AllowMove As Boolean = True
-        Public Property AllowSize As Boolean = True
+        Friend Property AllowMove As Boolean = True
+        Friend Property AllowSize As Boolean = True
         Public Property FixedWidth As Boolean
         Public Property ShowInCustomizationForm As Boolean = True
-        Public Property AllowMoveToCustomizationForm As Boolean = True
     End Class
 
     ''' <summary>A column of a tree list: its values are kept in each node.</summary>
@@ -825,8 +729,8 @@ Namespace DevExpress.XtraTreeList.Columns
         Public Property Tag As Object
         Public Property ColumnEdit As DevExpress.XtraEditors.Repository.RepositoryItem
         Public Property SortOrder As DevExpress.Data.ColumnSortOrder
-        Public Property SortIndex As Integer = -1
-        Public Property UnboundType As DevExpress.Data.UnboundColumnType
+        Friend Property SortIndex As Integer = -1
+        Friend Property UnboundType As DevExpress.Data.UnboundColumnType
         Public ReadOnly Property OptionsColumn As New TreeListOptionsColumn
         Public ReadOnly Property AppearanceCell As New AppearanceObject
         Public ReadOnly Property AppearanceHeader As New AppearanceObject
@@ -871,7 +775,7 @@ Namespace DevExpress.XtraTreeList.Columns
         End Property
         Public Sub BestFit()
         End Sub
-        Public Function GetCaption() As String
+        Friend Function GetCaption() As String
             Return If(_caption <> "", _caption, FieldName)
         End Function
     End Class
@@ -890,7 +794,7 @@ Namespace DevExpress.XtraTreeList.Columns
         Public Function ColumnByFieldName(ByVal sFieldName As String) As TreeListColumn
             Return Me.FirstOrDefault(Function(c) String.Equals(c.FieldName, sFieldName, StringComparison.OrdinalIgnoreCase))
         End Function
-        Public Function ColumnByName(ByVal sName As String) As TreeListColumn
+        Friend Function ColumnByName(ByVal sName As String) As TreeListColumn
             Return Me.FirstOrDefault(Function(c) String.Equals(c.Name, sName, StringComparison.OrdinalIgnoreCase))
         End Function
         Public Overloads Function Add() As TreeListColumn
@@ -995,15 +899,6 @@ Namespace DevExpress.XtraTreeList.Nodes
                 Return If(_owner Is Nothing, Nothing, _owner.ParentNode)
             End Get
         End Property
-        Public ReadOnly Property RootNode As TreeListNode
-            Get
-                Dim n = Me
-                While n.ParentNode IsNot Nothing
-                    n = n.ParentNode
-                End While
-                Return n
-            End Get
-        End Property
         Public ReadOnly Property Level As Integer
             Get
                 Return If(ParentNode Is Nothing, 0, ParentNode.Level + 1)
@@ -1014,41 +909,19 @@ Namespace DevExpress.XtraTreeList.Nodes
                 Return _nodes.Count > 0
             End Get
         End Property
-        Public ReadOnly Property HasAsParent(ByVal node As TreeListNode) As Boolean
-            Get
-                Dim p = ParentNode
-                While p IsNot Nothing
-                    If p Is node Then Return True
-                    p = p.ParentNode
-                End While
-                Return False
-            End Get
-        End Property
         Public ReadOnly Property Index As Integer
             Get
                 Return If(_owner Is Nothing, -1, _owner.IndexOf(Me))
             End Get
         End Property
-        Public ReadOnly Property FirstNode As TreeListNode
+        Friend ReadOnly Property FirstNode As TreeListNode
             Get
                 Return If(_nodes.Count > 0, _nodes(0), Nothing)
             End Get
         End Property
-        Public ReadOnly Property LastNode As TreeListNode
+        Friend ReadOnly Property LastNode As TreeListNode
             Get
                 Return If(_nodes.Count > 0, _nodes(_nodes.Count - 1), Nothing)
-            End Get
-        End Property
-        Public ReadOnly Property PrevNode As TreeListNode
-            Get
-                Dim i = Index
-                Return If(i > 0, _owner(i - 1), Nothing)
-            End Get
-        End Property
-        Public ReadOnly Property NextNode As TreeListNode
-            Get
-                Dim i = Index
-                Return If(i >= 0 AndAlso i < _owner.Count - 1, _owner(i + 1), Nothing)
             End Get
         End Property
         Public Property Tag As Object
@@ -1066,16 +939,6 @@ Namespace DevExpress.XtraTreeList.Nodes
             Set(value As Boolean)
                 _visible = value
             End Set
-        End Property
-        Friend ReadOnly Property IsVisibleInTree As Boolean
-            Get
-                Dim p = ParentNode
-                While p IsNot Nothing
-                    If Not p.Expanded Then Return False
-                    p = p.ParentNode
-                End While
-                Return True
-            End Get
         End Property
         Public Property Selected As Boolean
             Get
@@ -1155,7 +1018,7 @@ Namespace DevExpress.XtraTreeList.Nodes
                 _imageIndex = value : UpdateTreeNode()
             End Set
         End Property
-        Public Property SelectImageIndex As Integer
+        Friend Property SelectImageIndex As Integer
             Get
                 Return _selectImageIndex
             End Get
@@ -1298,12 +1161,12 @@ Namespace DevExpress.XtraTreeList.Nodes
                 Return _list(index)
             End Get
         End Property
-        Public ReadOnly Property FirstNode As TreeListNode
+        Friend ReadOnly Property FirstNode As TreeListNode
             Get
                 Return If(_list.Count > 0, _list(0), Nothing)
             End Get
         End Property
-        Public ReadOnly Property LastNode As TreeListNode
+        Friend ReadOnly Property LastNode As TreeListNode
             Get
                 Return If(_list.Count > 0, _list(_list.Count - 1), Nothing)
             End Get

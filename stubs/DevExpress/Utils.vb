@@ -120,7 +120,7 @@ Namespace DevExpress.Utils
         End Sub
 
         ''' <summary>The WinForms ContentAlignment these options stand for.</summary>
-        Public Function ToContentAlignment(ByVal eDefault As ContentAlignment) As ContentAlignment
+        Friend Function ToContentAlignment(ByVal eDefault As ContentAlignment) As ContentAlignment
             Dim iCol As Integer, iRow As Integer
             Select Case _h
                 Case HorzAlignment.Near : iCol = 0
@@ -139,7 +139,7 @@ Namespace DevExpress.Utils
             Return CType(1 << (iRow * 4 + iCol), ContentAlignment)
         End Function
 
-        Public Function ToHorizontalAlignment() As HorizontalAlignment
+        Friend Function ToHorizontalAlignment() As HorizontalAlignment
             Select Case _h
                 Case HorzAlignment.Center : Return HorizontalAlignment.Center
                 Case HorzAlignment.Far : Return HorizontalAlignment.Right
@@ -183,20 +183,12 @@ Namespace DevExpress.Utils
                 _text = value : Notify()
             End Set
         End Property
-        Public Property UseBorderColor As Boolean
+        Friend Property UseBorderColor As Boolean
             Get
                 Return _border
             End Get
             Set(value As Boolean)
                 _border = value : Notify()
-            End Set
-        End Property
-        Public Property UseImage As Boolean
-            Get
-                Return _image
-            End Get
-            Set(value As Boolean)
-                _image = value : Notify()
             End Set
         End Property
         Private Sub Notify()
@@ -226,14 +218,6 @@ Namespace DevExpress.Utils
                 _back = value : _options.UseBackColor = Not value.IsEmpty
             End Set
         End Property
-        Public Property BackColor2 As Color
-            Get
-                Return _back2
-            End Get
-            Set(value As Color)
-                _back2 = value : RaiseChanged()
-            End Set
-        End Property
         Public Property ForeColor As Color
             Get
                 Return _fore
@@ -242,7 +226,7 @@ Namespace DevExpress.Utils
                 _fore = value : _options.UseForeColor = Not value.IsEmpty
             End Set
         End Property
-        Public Property BorderColor As Color
+        Friend Property BorderColor As Color
             Get
                 Return _border
             End Get
@@ -258,9 +242,7 @@ Namespace DevExpress.Utils
                 _font = value : _options.UseFont = value IsNot Nothing
             End Set
         End Property
-        Public Property FontSizeDelta As Integer
         Public Property FontStyleDelta As FontStyle
-        Public Property GradientMode As Drawing2D.LinearGradientMode
         Public Property Image As Image
         Public ReadOnly Property Options As AppearanceOptions
             Get
@@ -309,7 +291,7 @@ Namespace DevExpress.Utils
         End Sub
 
         ''' <summary>Puts the colours and font that are in use onto a WinForms control.</summary>
-        Public Sub ApplyTo(ByVal ctl As Control)
+        Friend Sub ApplyTo(ByVal ctl As Control)
             If ctl Is Nothing Then Exit Sub
             If _options.UseBackColor AndAlso Not _back.IsEmpty Then ctl.BackColor = _back
             If _options.UseForeColor AndAlso Not _fore.IsEmpty Then ctl.ForeColor = _fore
@@ -334,8 +316,7 @@ Namespace DevExpress.Utils
         Public Property ImageList As Object
         Public Property ImageToTextAlignment As DevExpress.XtraEditors.ImageAlignToText
         Public Property Location As DevExpress.XtraEditors.ImageLocation
-        Public Property SvgImage As Object
-        Public Property SvgImageSize As Size
+        Friend Property SvgImageSize As Size
     End Class
 
     ''' <summary>An indexed list of images (the ImageList of the tree lists and buttons).</summary>
@@ -383,10 +364,10 @@ Namespace DevExpress.Utils
                 If value IsNot Nothing Then _list.ImageStream = value
             End Set
         End Property
-        Public Sub AddImage(ByVal img As Image)
+        Friend Sub AddImage(ByVal img As Image)
             _list.Images.Add(img)
         End Sub
-        Public Sub AddImage(ByVal img As Image, ByVal sName As String)
+        Friend Sub AddImage(ByVal img As Image, ByVal sName As String)
             _list.Images.Add(sName, img)
         End Sub
         Public Sub SetKeyName(ByVal iIndex As Integer, ByVal sName As String)
@@ -480,7 +461,6 @@ Namespace DevExpress.Utils.Layout
                 Return _rows
             End Get
         End Property
-        Public Property UseSkinIndents As Boolean
 
         Friend Sub ApplyLayout()
             MyBase.ColumnStyles.Clear()
@@ -516,7 +496,7 @@ Namespace DevExpress.Data
         Descending = 2
     End Enum
 
-    Public Enum UnboundColumnType
+    Friend Enum UnboundColumnType
         Bound = 0
         [Integer] = 1
         [Decimal] = 2
@@ -550,9 +530,6 @@ Namespace DevExpress.LookAndFeel
         Public Property UseDefaultLookAndFeel As Boolean = True
         Public Property UseWindowsXPTheme As Boolean
         Public Property Style As LookAndFeelStyle = LookAndFeelStyle.Skin
-        Public Sub SetSkinStyle(ByVal sSkinName As String)
-            SkinName = sSkinName
-        End Sub
     End Class
 
 End Namespace
