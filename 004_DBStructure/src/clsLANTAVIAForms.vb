@@ -886,6 +886,7 @@ Partial Public Class clsLANTAVIAForms
                     Return bResult
                 End If
                 sqlSource.ConnectionOptions.DbCommandTimeout = 300
+                AddHandler sqlSource.ConfigureDataConnection, AddressOf SourceConfigureDataConnection
                 ' This is a static switch that affects every SqlDataSource in the process. The
                 ' generated text starts with SET TRANSACTION and BEGIN TRANSACTION rather than a
                 ' single SELECT.
