@@ -1,5 +1,6 @@
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("Client.Tests")>
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("BrataTec.Tests")>
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("DBStructure.Tests")>
 
 ''' <summary>
 ''' The client's start: reads Server.dat, opens the first database at its client address, sets up

@@ -145,16 +145,19 @@ Friend Class frmMenu
         If frmScreen Is Nothing Then Return Nothing
 
         Dim oScreen As Object = frmScreen
-        If sMenuName.EndsWith("_entry") OrElse sMenuName.StartsWith("mnuadd") Then
-            oScreen.Mode = enumFormOpeningMode.AddNew
-        ElseIf sMenuName.EndsWith("_edit") OrElse sMenuName.StartsWith("mnuedit") Then
-            oScreen.Mode = enumFormOpeningMode.Edit
-        ElseIf sMenuName.EndsWith("_view") OrElse sMenuName.StartsWith("mnuview") Then
-            oScreen.Mode = enumFormOpeningMode.VIEW
-        ElseIf sMenuName.EndsWith("listbox") Then
-            oScreen.Mode = enumFormOpeningMode.LISTBOX
-        ElseIf sMenuName.EndsWith("listing") Then
-            oScreen.Mode = enumFormOpeningMode.LISTING
+        ' Only the screens that have a Mode take the one their name ends with.
+        If frmScreen.GetType.GetProperties.Any(Function(prpScreen) prpScreen.Name = "Mode") Then
+            If sMenuName.EndsWith("_entry") OrElse sMenuName.StartsWith("mnuadd") Then
+                oScreen.Mode = enumFormOpeningMode.AddNew
+            ElseIf sMenuName.EndsWith("_edit") OrElse sMenuName.StartsWith("mnuedit") Then
+                oScreen.Mode = enumFormOpeningMode.Edit
+            ElseIf sMenuName.EndsWith("_view") OrElse sMenuName.StartsWith("mnuview") Then
+                oScreen.Mode = enumFormOpeningMode.VIEW
+            ElseIf sMenuName.EndsWith("listbox") Then
+                oScreen.Mode = enumFormOpeningMode.LISTBOX
+            ElseIf sMenuName.EndsWith("listing") Then
+                oScreen.Mode = enumFormOpeningMode.LISTING
+            End If
         End If
         ' These two build their grid (and load their rows) in Initialise, once Mode is set.
         If TypeOf frmScreen Is DBStructure.frmPriceLevel OrElse TypeOf frmScreen Is DBStructure.frmPricingMethodPriority Then oScreen.Initialise()

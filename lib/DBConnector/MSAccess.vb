@@ -61,6 +61,7 @@ Public Class MSAccess
     End Function
 
     Public Overrides Function Date2SQL(ByVal dtValue As Date) As String
+        If dtValue.Year <= 1900 Then Return "NULL"
         Return "#" & dtValue.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) & "#"
     End Function
 End Class

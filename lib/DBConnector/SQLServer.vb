@@ -127,8 +127,12 @@ Public Class SQLServer
         Return _eVersion
     End Function
 
-    ''' <summary>A datetime literal in the form SQL Server reads the same under any DATEFORMAT.</summary>
+    ''' <summary>
+    ''' A datetime literal in the form SQL Server reads the same under any DATEFORMAT; NULL for an
+    ''' unset date (year 1900 or before), which the callers look up with IS NULL.
+    ''' </summary>
     Public Overrides Function Date2SQL(ByVal dtValue As Date) As String
+        If dtValue.Year <= 1900 Then Return "NULL"
         Return "'" & dtValue.ToString("yyyyMMdd HH:mm:ss", CultureInfo.InvariantCulture) & "'"
     End Function
 End Class
