@@ -1782,7 +1782,61 @@ CREATE TABLE [FMS_JournalHeader] (
     [PostedByID] bigint NOT NULL DEFAULT 0,
     [PostedDate] datetime NULL,
     [LastUpdateByID] bigint NOT NULL DEFAULT 0,
-    [LastUpdateDate] datetime NULL
+    [LastUpdateDate] datetime NULL,
+    [Synced] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_JournalDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [JournalHeaderID] bigint NOT NULL DEFAULT 0,
+    [JournalLineNo] int NOT NULL DEFAULT 0,
+    [GL_LocationID] bigint NOT NULL DEFAULT 0,
+    [GL_AccountID] bigint NOT NULL DEFAULT 0,
+    [Amount] decimal(18,6) NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NULL,
+    [IsReconciled] int NOT NULL DEFAULT 0,
+    [ParentJournalID] bigint NOT NULL DEFAULT 0,
+    [EnteredAmount] float NOT NULL DEFAULT 0,
+    [BASCategoryID] bigint NOT NULL DEFAULT 0,
+    [ExchangeRate] decimal(18,6) NOT NULL DEFAULT 0,
+    [CurrencyID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+-- Journal sync across databases (lib/Multicompany SyncJournal, the server's journal timer).
+CREATE TABLE [CompanyChild] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CompanyCode] nvarchar(50) NULL,
+    [DatabaseName] nvarchar(255) NULL,
+    [IPAddress] nvarchar(255) NULL,
+    [Password] nvarchar(255) NULL,
+    [PortNumber] int NOT NULL DEFAULT 0,
+    [UserName] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [ChildAccountMapping] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CompanyChildID] bigint NOT NULL DEFAULT 0,
+    [ChildAccountID] bigint NOT NULL DEFAULT 0,
+    [ChildAccountCode] nvarchar(50) NULL,
+    [ChildAccountDesc] nvarchar(255) NULL,
+    [AccountID] bigint NOT NULL DEFAULT 0,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [ChildCostCentreMapping] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CompanyChildID] bigint NOT NULL DEFAULT 0,
+    [ChildCostCentreID] bigint NOT NULL DEFAULT 0,
+    [ChildCostCentreCode] nvarchar(50) NULL,
+    [ChildCostCentreDesc] nvarchar(255) NULL,
+    [CostCentreID] bigint NOT NULL DEFAULT 0,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL
 )
 GO
 
@@ -2755,6 +2809,12 @@ INSERT INTO [FormatType] ([Name]) VALUES ('DecimalTwo')
 INSERT INTO [Format] ([FormatTypeID], [LanguageID], [FormatString]) VALUES (@@IDENTITY, 1, '0.00')
 INSERT INTO [FormatType] ([Name]) VALUES ('Date_Short')
 INSERT INTO [Format] ([FormatTypeID], [LanguageID], [FormatString]) VALUES (@@IDENTITY, 1, 'dd/MM/yyyy')
+INSERT INTO [FormatType] ([Name]) VALUES ('DATE_Medium')
+INSERT INTO [Format] ([FormatTypeID], [LanguageID], [FormatString]) VALUES (@@IDENTITY, 1, 'dd MMM yyyy')
+INSERT INTO [FormatType] ([Name]) VALUES ('DATE_AndTime')
+INSERT INTO [Format] ([FormatTypeID], [LanguageID], [FormatString]) VALUES (@@IDENTITY, 1, 'dd/MM/yyyy HH:mm')
+INSERT INTO [FormatType] ([Name]) VALUES ('Integer')
+INSERT INTO [Format] ([FormatTypeID], [LanguageID], [FormatString]) VALUES (@@IDENTITY, 1, '#,##0')
 GO
 
 -- The first administrator: user name admin, password admin (change it after the first login).

@@ -195,6 +195,10 @@ Public Class StandInConnection
                 trnBuild.Commit()
             End Using
         End Using
+        ' A write-ahead log left by a deleted file of that name would be replayed into the new one.
+        For Each sStale As String In {sFile & "-wal", sFile & "-shm"}
+            If File.Exists(sStale) Then File.Delete(sStale)
+        Next
         File.Move(sTemp, sFile)
     End Sub
 
