@@ -10,8 +10,6 @@ namespace LANTAVIA.Enums
         BOTH = 3,
         // Names the callers use for the members above.
         CheckForValidID = NOTEXIST, Unmatched = NOTEXIST, ValAdvText_NotNull = EMPTY,
-        AllInvalid = BOTH,
-        // Members the callers use that the list above did not hold.
-        Invalid = 4
+        AllInvalid = BOTH, Invalid = EMPTY
     }
 }

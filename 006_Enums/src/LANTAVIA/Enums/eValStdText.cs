@@ -7,9 +7,11 @@ namespace LANTAVIA.Enums
     {
         EMPTY = 1,
         NOTEMPTY = 2,
-        // Names the callers use for the members above.
-        strTextNotEmpty = NOTEMPTY, MustEmpty = EMPTY,
+        // Names the callers use for the members above. As in EValAdvText, a member names the
+        // fault it refuses: EMPTY refuses an empty text, NOTEMPTY a text that is not empty
+        // (clsCommonFunctions.ValidateStdText tests Invalid and MustEmpty).
+        Invalid = EMPTY, strTextNotEmpty = EMPTY, MustEmpty = NOTEMPTY,
         // Members the callers use that the list above did not hold.
-        Invalid = 3, EnhancedInvalid = 4, enValTSpecial = 5
+        EnhancedInvalid = 4, enValTSpecial = 5
     }
 }
