@@ -13,14 +13,15 @@ Public Class clsRMS_Transfers
   ''' <summary>
   ''' How a transfer takes the record's descendants along ([RMS_Transfers].[Descendants]): not at
   ''' all, all qualifying descendants, those at the selected old location, a descendant transfer
-  ''' still open (Partial_Completion) or one completed with its parent.
+  ''' still open (Partial_Completion) or one completed with its parent. The values are those of
+  ''' eRMS_TransferDescendants, which the stored rows carry.
   ''' </summary>
   Public Enum Descendants
-    None = 0
-    All_Records = 1
-    Multiple_Locations_Selected = 2
-    Partial_Completion = 3
-    Completed = 4
+    None = eRMS_TransferDescendants.No
+    All_Records = eRMS_TransferDescendants.All
+    Multiple_Locations_Selected = eRMS_TransferDescendants.Location
+    Partial_Completion = eRMS_TransferDescendants.Descendant
+    Completed = eRMS_TransferDescendants.NA
   End Enum
 
 #Region " Populate Entities "
