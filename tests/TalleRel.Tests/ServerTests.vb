@@ -275,6 +275,46 @@ Public Class ServerTests
     End Sub
 
     <Fact>
+    Public Sub SyncJournalBringsAChildJournalIntoTheParentOnceOnTheMappedAccounts()
+        ' A second database in the settings file: the child company SYNCCHILD, a stand-in database of its own.
+        If File.Exists("SYNCCHILD.sqlite") Then File.Delete("SYNCCHILD.sqlite")
+        Dim typServerInfo As New IniFile.cls_ServerInfo
+        Assert.True(New IniFile.Processor(Mod_Global.gchlHandler).LoadIniFile(typServerInfo, True, True))
+        typServerInfo.Databases.Add(New IniFile.cls_Database With {.DatabaseCode = "SYNCCHILD", .ServerIPAddress = "127.0.0.1", .ClientIPAddress = "127.0.0.1", .DatabaseName = "SYNCCHILD", .UserName = "sa", .Password = "sa"})
+        Assert.True(New IniFile.Processor(Mod_Global.gchlHandler).WriteIniFile(typServerInfo))
+        Try
+            Dim dbcChild As New DBConnector.SQLServer
+            Assert.True(dbcChild.OpenConnection("127.0.0.1", 0, "SYNCCHILD", "sa", "sa", ""))
+            Assert.True(dbcChild.ExecSQL("INSERT INTO [FMS_GL_Account] ([AccountID], [GL_AccountNo]) VALUES (11, '4-1000')"))
+            Dim lChildGLAccountID As Long = dbcChild.Identity
+            Assert.True(dbcChild.ExecSQL("INSERT INTO [FMS_JournalHeader] ([JournalNo], [JournalDate], [Amount], [Active]) VALUES ('CJ1', '2026-03-01', 100, 1)"))
+            Dim lChildJournalID As Long = dbcChild.Identity
+            Assert.True(dbcChild.ExecSQL("INSERT INTO [FMS_JournalDetail] ([JournalHeaderID], [JournalLineNo], [GL_LocationID], [GL_AccountID], [Amount]) VALUES (" & lChildJournalID & ", 1, 5, " & lChildGLAccountID & ", 100) " &
+                                         "INSERT INTO [FMS_JournalDetail] ([JournalHeaderID], [JournalLineNo], [GL_LocationID], [GL_AccountID], [Amount]) VALUES (" & lChildJournalID & ", 2, 5, " & lChildGLAccountID & ", -100)"))
+            dbcChild.CloseDatabase()
+            ' The parent knows the child, its account 11 as its own 21 and its cost centre 5 as 7.
+            Dim dbcMain As DBConnector.SQLServer = MainDatabase()
+            Assert.True(dbcMain.ExecSQL("INSERT INTO [CompanyChild] ([CompanyCode]) VALUES ('SYNCCHILD')"))
+            Dim lCompanyChildID As Long = dbcMain.Identity
+            Assert.True(dbcMain.ExecSQL("INSERT INTO [FMS_GL_Account] ([AccountID], [GL_AccountNo]) VALUES (21, '9-1000')"))
+            Dim lParentGLAccountID As Long = dbcMain.Identity
+            Assert.True(dbcMain.ExecSQL("INSERT INTO [ChildAccountMapping] ([CompanyChildID], [ChildAccountID], [AccountID]) VALUES (" & lCompanyChildID & ", 11, 21) " &
+                                        "INSERT INTO [ChildCostCentreMapping] ([CompanyChildID], [ChildCostCentreID], [CostCentreID]) VALUES (" & lCompanyChildID & ", 5, 7)"))
+            dbcMain.CloseDatabase()
+
+            Multicompany.clsMulticompany.SyncJournal("MAIN", "")
+            Multicompany.clsMulticompany.SyncJournal("MAIN", "")
+
+            Assert.Equal(1, RowCount("SELECT * FROM [FMS_JournalHeader] WHERE [JournalNo] = 'CJ1'"))
+            Assert.Equal(2, RowCount("SELECT * FROM [FMS_JournalDetail] INNER JOIN [FMS_JournalHeader] ON [FMS_JournalHeader].[ID] = [FMS_JournalDetail].[JournalHeaderID] " &
+                                     "WHERE [JournalNo] = 'CJ1' AND [GL_AccountID] = " & lParentGLAccountID & " AND [GL_LocationID] = 7"))
+        Finally
+            typServerInfo.Databases.RemoveAt(typServerInfo.Databases.Count - 1)
+            Call New IniFile.Processor(Mod_Global.gchlHandler).WriteIniFile(typServerInfo)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub InstallerNamesTheServiceFromTheSettingsFile()
         Using typInstaller As New ProjectInstaller
             Assert.Equal(cServerName, typInstaller.ServiceInstaller1.ServiceName)
