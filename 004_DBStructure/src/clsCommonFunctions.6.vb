@@ -765,7 +765,7 @@ Partial Public Class clsCommonFunctions
 
             Dim sParamHidden As String = ""
 
-            sParamHidden = typConnection.prmParameters.GetParamID("LANTAVIA_SYSTEM_COLOUR", LANTAVIA.Enums.SearchParam_Types.Code_EqualTo, sParamCode, LANTAVIA.Enums.SearchParam_SortByTypes.HiddenValue)
+            sParamHidden = typConnection.prmParameters.GetParamClass("LANTAVIA_SYSTEM_COLOUR", LANTAVIA.Enums.SearchParam_SortByTypes.Code, sParamCode).TextField1
 
             ' A blank system colour parameter falls back to the caller's default colour string.
             If sParamHidden = "" Then
