@@ -80,7 +80,8 @@ CREATE TABLE [Param_ML] (
     [ParamID] bigint NOT NULL,
     [LanguageID] bigint NOT NULL,
     [Code] nvarchar(100) NULL,
-    [Description] nvarchar(255) NULL
+    [Description] nvarchar(255) NULL,
+    [TextField1] nvarchar(255) NULL
 )
 GO
 

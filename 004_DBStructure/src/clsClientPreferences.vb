@@ -786,7 +786,7 @@ Public Class clsClientPreferences
                         'Get the FieldName
                         sTag = Mid(CStr(objControl.Tag), 9)
                         If sTag Is Nothing Then sTag = ""
-                        lGroupNameID = CLng(clsParamVar.GetNumericValue(typConnection, "CLIENT_PREFERENCES_FIELDS", ReturnTypes.ID, sTag, ReturnTypes.ID, False, False))
+                        lGroupNameID = CLng(clsParamVar.GetNumericValue(typConnection, "CLIENT_PREFERENCES_FIELDS", ReturnTypes.Code, sTag, ReturnTypes.NumField1, False, False))
                         CreateClientPreferenceObject(hstClientPreferences, sTag, lGroupNameID, typConnection)
 
                         'Set the ID
@@ -803,7 +803,7 @@ Public Class clsClientPreferences
                         'Get the FieldName
                         sTag = Mid(CStr(objControl.Tag), 6)
                         If sTag Is Nothing Then sTag = ""
-                        If lGroupNameID = 0 Then lGroupNameID = CLng(clsParamVar.GetNumericValue(typConnection, "CLIENT_PREFERENCES_FIELDS", ReturnTypes.ID, sTag, ReturnTypes.ID, False, False))
+                        If lGroupNameID = 0 Then lGroupNameID = CLng(clsParamVar.GetNumericValue(typConnection, "CLIENT_PREFERENCES_FIELDS", ReturnTypes.Code, sTag, ReturnTypes.NumField1, False, False))
                         CreateClientPreferenceObject(hstClientPreferences, sTag, lGroupNameID, typConnection)
                         'Set the Hide variable
                         If CType(objControl, LANTAVIA_DX_Controls.LANTAVIA_DX_Checkbox).Checked = True Then
@@ -815,7 +815,7 @@ Public Class clsClientPreferences
                         'Get the FieldName
                         sTag = Mid(CStr(objControl.Tag), 11)
                         If sTag Is Nothing Then sTag = ""
-                        If lGroupNameID = 0 Then lGroupNameID = CLng(clsParamVar.GetNumericValue(typConnection, "CLIENT_PREFERENCES_FIELDS", ReturnTypes.ID, sTag, ReturnTypes.ID, False, False))
+                        If lGroupNameID = 0 Then lGroupNameID = CLng(clsParamVar.GetNumericValue(typConnection, "CLIENT_PREFERENCES_FIELDS", ReturnTypes.Code, sTag, ReturnTypes.NumField1, False, False))
                         CreateClientPreferenceObject(hstClientPreferences, sTag, lGroupNameID, typConnection)
                         'Set the Mandatory variable
                         If CType(objControl, LANTAVIA_DX_Controls.LANTAVIA_DX_Checkbox).Checked = True Then

@@ -723,6 +723,9 @@ Namespace DevExpress.XtraGrid.Views.Base
 
         Private Sub List_Changed(sender As Object, e As ListChangedEventArgs)
             _expressionCache.Clear()
+            ' An editor the user has not typed in holds no value of its own: the rows moved under it.
+            Dim g = InnerGrid
+            If g IsNot Nothing AndAlso g.IsCurrentCellInEditMode AndAlso Not g.IsCurrentCellDirty Then g.CancelEdit()
             If e.ListChangedType = ListChangedType.Reset OrElse e.ListChangedType = ListChangedType.ItemDeleted OrElse e.ListChangedType = ListChangedType.ItemAdded Then
                 If _focusedRow >= RowCount Then SetFocusedRowInternal(RowCount - 1)
                 If _focusedRow < 0 AndAlso RowCount > 0 Then SetFocusedRowInternal(0)
