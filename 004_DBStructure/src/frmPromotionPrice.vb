@@ -922,6 +922,21 @@ Partial Public Class frmPromotionPrice
 	''' Points a unit box at the units of the product, else of the style, else of the group (as
 	''' the grid lines do).
 	''' </summary>
+	''' <summary>
+	''' Sets up the unit box for the chosen product, style or group and shows the sales unit that a
+	''' product or style brings (lUOMID is set before the box shows it, so the box's own change wins).
+	''' </summary>
+	Private Sub ShowSalesUOM(ByVal txtUOM As LANTAVIA_DX_Controls.LANTAVIA_DX_Textbox_Advanced, ByVal lProductID As Long, ByVal lProductGroupID As Long, ByVal lProductStyleID As Long, ByRef lUOMID As Long)
+		SetUOMLookup(txtUOM, lProductID, lProductGroupID, lProductStyleID)
+		lUOMID = 0
+		If lProductID > 0 Then
+			lUOMID = clsProduct.GetProduct(_typConnection, lProductID, False, True).Sales_UOMID
+		ElseIf lProductStyleID > 0 Then
+			lUOMID = clsProductStyle.GetProductStyleSalesUOM(lProductStyleID, _typConnection)
+		End If
+		txtUOM.Code = clsParamVar.GetValue(_typConnection, "UNIT_OF_MEASURE", LANTAVIA.Enums.ReturnTypes.ID, lUOMID, LANTAVIA.Enums.ReturnTypes.Code, False, False)
+	End Sub
+
 	Private Sub SetUOMLookup(ByVal txtUOM As LANTAVIA_DX_Controls.LANTAVIA_DX_Textbox_Advanced, ByVal lProductID As Long, ByVal lProductGroupID As Long, ByVal lProductStyleID As Long)
 		txtUOM.ParamName = ""
 		txtUOM.DetailsObject = Nothing
@@ -1351,14 +1366,7 @@ Partial Public Class frmPromotionPrice
 	Private Sub txtProduct_ID_Changed(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtProduct.ID_Changed, txtProductGroup.ID_Changed, txtProductStyle.ID_Changed
 		Try
 			If _bIsLoading Then Exit Sub
-			SetUOMLookup(txtSalesUOM, txtProduct.ID, txtProductGroup.ID, txtProductStyle.ID)
-			_lSalesUOMID = 0
-			If txtProduct.ID > 0 Then
-				_lSalesUOMID = clsProduct.GetProduct(_typConnection, txtProduct.ID, False, True).Sales_UOMID
-			ElseIf txtProductStyle.ID > 0 Then
-				_lSalesUOMID = clsProductStyle.GetProductStyleSalesUOM(txtProductStyle.ID, _typConnection)
-			End If
-			txtSalesUOM.Code = clsParamVar.GetValue(_typConnection, "UNIT_OF_MEASURE", LANTAVIA.Enums.ReturnTypes.ID, _lSalesUOMID, LANTAVIA.Enums.ReturnTypes.Code, False, False)
+			ShowSalesUOM(txtSalesUOM, txtProduct.ID, txtProductGroup.ID, txtProductStyle.ID, _lSalesUOMID)
 		Catch ex As Exception
 			_typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
 		End Try
@@ -1376,14 +1384,7 @@ Partial Public Class frmPromotionPrice
 	Private Sub txtSupplyAltProduct_ID_Changed(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtSupplyAltProduct.ID_Changed, txtSupplyAltProdGroup.ID_Changed, txtSupplyAltProductStyle.ID_Changed
 		Try
 			If _bIsLoading Then Exit Sub
-			SetUOMLookup(txtSupplyAltUOM, txtSupplyAltProduct.ID, txtSupplyAltProdGroup.ID, txtSupplyAltProductStyle.ID)
-			_lSupplyAltUOMID = 0
-			If txtSupplyAltProduct.ID > 0 Then
-				_lSupplyAltUOMID = clsProduct.GetProduct(_typConnection, txtSupplyAltProduct.ID, False, True).Sales_UOMID
-			ElseIf txtSupplyAltProductStyle.ID > 0 Then
-				_lSupplyAltUOMID = clsProductStyle.GetProductStyleSalesUOM(txtSupplyAltProductStyle.ID, _typConnection)
-			End If
-			txtSupplyAltUOM.Code = clsParamVar.GetValue(_typConnection, "UNIT_OF_MEASURE", LANTAVIA.Enums.ReturnTypes.ID, _lSupplyAltUOMID, LANTAVIA.Enums.ReturnTypes.Code, False, False)
+			ShowSalesUOM(txtSupplyAltUOM, txtSupplyAltProduct.ID, txtSupplyAltProdGroup.ID, txtSupplyAltProductStyle.ID, _lSupplyAltUOMID)
 		Catch ex As Exception
 			_typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
 		End Try
