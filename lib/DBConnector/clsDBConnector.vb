@@ -178,11 +178,11 @@ Public MustInherit Class clsDBConnector
         Return cmdCommand
     End Function
 
-    ''' <summary>Nothing when the query fails (the error is kept).</summary>
-    Public Function GetDataSet(ByVal sSQL As String, Optional ByVal sTableName As String = "Table") As DataSet Implements IDatabaseInterface.GetDataSet
+    ''' <summary>Nothing when the query fails (the error is kept). htParameters as for ExecSQL.</summary>
+    Public Function GetDataSet(ByVal sSQL As String, Optional ByVal sTableName As String = "Table", Optional ByVal htParameters As Hashtable = Nothing) As DataSet Implements IDatabaseInterface.GetDataSet
         SyncLock _objLock
             Try
-                Using cmdCommand As DbCommand = CreateCommand(sSQL, Nothing)
+                Using cmdCommand As DbCommand = CreateCommand(sSQL, htParameters)
                     Using dadAdapter As DbDataAdapter = Factory.CreateDataAdapter()
                         Dim dtsReturn As New DataSet
                         dadAdapter.SelectCommand = cmdCommand
@@ -197,14 +197,14 @@ Public MustInherit Class clsDBConnector
         End SyncLock
     End Function
 
-    Public Function GetDataTable(ByVal sSQL As String) As DataTable Implements IDatabaseInterface.GetDataTable
-        Dim dtsData As DataSet = GetDataSet(sSQL)
+    Public Function GetDataTable(ByVal sSQL As String, Optional ByVal htParameters As Hashtable = Nothing) As DataTable Implements IDatabaseInterface.GetDataTable
+        Dim dtsData As DataSet = GetDataSet(sSQL, "Table", htParameters)
         If dtsData Is Nothing OrElse dtsData.Tables.Count = 0 Then Return Nothing
         Return dtsData.Tables(0)
     End Function
 
-    Public Function GetDataView(ByVal sSQL As String) As DataView Implements IDatabaseInterface.GetDataView
-        Dim dtbData As DataTable = GetDataTable(sSQL)
+    Public Function GetDataView(ByVal sSQL As String, Optional ByVal htParameters As Hashtable = Nothing) As DataView Implements IDatabaseInterface.GetDataView
+        Dim dtbData As DataTable = GetDataTable(sSQL, htParameters)
         If dtbData Is Nothing Then Return Nothing
         Return dtbData.DefaultView
     End Function

@@ -20,9 +20,9 @@ Public Interface IDatabaseInterface
     Function Clone() As IDatabaseInterface
     Property BypassSafetyChecks As Boolean
 
-    Function GetDataSet(ByVal sSQL As String, Optional ByVal sTableName As String = "Table") As DataSet
-    Function GetDataTable(ByVal sSQL As String) As DataTable
-    Function GetDataView(ByVal sSQL As String) As DataView
+    Function GetDataSet(ByVal sSQL As String, Optional ByVal sTableName As String = "Table", Optional ByVal htParameters As Hashtable = Nothing) As DataSet
+    Function GetDataTable(ByVal sSQL As String, Optional ByVal htParameters As Hashtable = Nothing) As DataTable
+    Function GetDataView(ByVal sSQL As String, Optional ByVal htParameters As Hashtable = Nothing) As DataView
     Function ExecSQL(ByVal sSQL As String, Optional ByVal htParameters As Hashtable = Nothing) As Boolean
     Function DatasetIsEmpty(ByVal dtsDataset As DataSet) As LANTAVIA.Enums.TrueFalseErrorType
 
