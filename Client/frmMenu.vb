@@ -53,12 +53,34 @@ Friend Class frmMenu
             If lstScreens.SelectedValue Is Nothing Then Exit Sub
             If lstScreens.SelectedValue.ToString = cChangePassword Then
                 gsecSecurity.ChangePassword().ShowDialog(Me)
+            ElseIf lstScreens.SelectedValue.ToString = "mnuclientpreferences" Then
+                OpenClientPreferences()
             Else
                 GetMenuForm(lstScreens.SelectedValue.ToString, True)
             End If
         Catch ex As Exception
             gchlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' frmClientPreferences edits one preference group, which its caller hands it: asks for the
+    ''' group's code (as the preference values listing shows it) and opens that group.
+    ''' </summary>
+    Private Sub OpenClientPreferences()
+        Dim frmGroup As New DBStructure.frmTextSelection(gtypConnection) With {.HeaderText = "Client Preferences", .SelectionText = "Preference group"}
+        frmGroup.ShowDialog(Me)
+        If Not frmGroup.Successful Then Exit Sub
+        Dim typGroup As LANTAVIA.Entities.cls_Param = DBStructure.clsParamVar.GetClass(gtypConnection, "CLIENT_PREFERENCES_GROUPNAME", ReturnTypes.Code, frmGroup.EnteredText.Trim.ToUpper)
+        If typGroup.ID = 0 Then
+            MsgBox("No preference group " & frmGroup.EnteredText.Trim.ToUpper & ".", MsgBoxStyle.Exclamation)
+            Exit Sub
+        End If
+        Dim frmPrefs As DBStructure.frmClientPreferences = CType(GetMenuForm("mnuclientpreferences", False), DBStructure.frmClientPreferences)
+        frmPrefs.Mode = enumFormOpeningMode.Edit
+        frmPrefs.GroupNameID = typGroup.ID
+        frmPrefs.GroupName = typGroup.Code
+        frmPrefs.Show()
     End Sub
 
     ''' <summary>

@@ -2831,12 +2831,18 @@ GO
 -- Yes/No (clsYesNoVar finds each by NumField1), the rounding directions (enumRoundingDirection in
 -- NumField1, for frmRounding), the country of language 1 (frmUser needs one for a new user) and
 -- the record lock types that the security, promotion and preference screens look up (by NumField1
--- or by ID, both the eRecordLockType value).
+-- or by ID, both the eRecordLockType value), and the price-level preference group with its one
+-- field MAX_PRICE_LEVEL (how many rows frmPriceLevel offers; an admin changes it in that group).
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('YESNO', 'Yes', 'Yes', 1)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('YESNO', 'No', 'No', 0)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('ROUNDING_DIRECTION', 'Up', 'Round up', 1)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('ROUNDING_DIRECTION', 'Down', 'Round down', 2)
 INSERT INTO [Param] ([Param], [Code], [Description]) VALUES ('COUNTRY', 'AU', 'Australia')
+INSERT INTO [Param] ([Param], [Code], [Description]) VALUES ('CLIENT_PREFERENCES_GROUPNAME', 'PRICE_LEVEL', 'Price levels')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField1], [FlagField1], [FlagField2], [FlagField3], [LastUpdated])
+    SELECT 'CLIENT_PREFERENCES_FIELDS', 'MAX_PRICE_LEVEL', 'Maximum number of price levels', [ID], '', 0, 0, 0, GETDATE() FROM [Param] WHERE [Param] = 'CLIENT_PREFERENCES_GROUPNAME' AND [Code] = 'PRICE_LEVEL'
+INSERT INTO [ClientPreferences] ([GroupNameID], [FieldName], [DefaultID], [LastUpdated])
+    SELECT [ID], 'MAX_PRICE_LEVEL', 10, GETDATE() FROM [Param] WHERE [Param] = 'CLIENT_PREFERENCES_GROUPNAME' AND [Code] = 'PRICE_LEVEL'
 SET IDENTITY_INSERT [Param] ON
 INSERT INTO [Param] ([ID], [Param], [Code], [Description], [NumField1]) VALUES (204, 'RECORD_LOCK_TYPE', '204', 'Promotion Price', 204)
 INSERT INTO [Param] ([ID], [Param], [Code], [Description], [NumField1]) VALUES (228, 'RECORD_LOCK_TYPE', '228', 'User', 228)
@@ -2848,7 +2854,7 @@ INSERT INTO [Param] ([ID], [Param], [Code], [Description], [NumField1]) VALUES (
 SET IDENTITY_INSERT [Param] OFF
 GO
 
--- The messages the security screens show (Handler.MLMsg_Handler; %V1% is the value the call passes).
+-- The messages the security, pricing and preference screens show (Handler.MLMsg_Handler; %V1%, %V2% are the values the call passes).
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmUser_1', 'The password and the confirmed password are not the same.')
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmUser_2', 'The country entered was not found.')
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmUser_3', 'Please enter a user code.')
@@ -2883,6 +2889,25 @@ INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('stdRecordLocked', 'Thi
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('stdNotLockedError', 'This record is no longer locked for you: it was not saved.')
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('PasswordsUpdateError', 'The passwords could not be updated.')
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsSecurity_ParentNotFound', 'The parent menu item %V1% was not found.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('stdSaved', 'The record has been saved.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('stdInvalidDuplicate', '%V1% already exists.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('stdInvalidRange', '%V1% is out of range.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('stdInvalidValue', '%V1% is not a valid value.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('stdNotNumeric', '%V1% must be a number.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('stdNumberInvalid', 'The number is outside the allowed range.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmBulkPricing_3', 'Delete the %V1% selected pricing record(s)?')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmPriceLevel_1', 'The price levels must be numbered in sequence, without gaps.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmPricingMethodPriority_1', 'The priorities must be numbered in sequence, without gaps.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmPricingMethodPriority_2', 'Each pricing method may be given only one priority.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmProductPriceLevels_1', 'Please select at least one price level.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmProductPriceLevels_2', 'Apply the percentage to every row of the grid?')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmProductPriceLevels_3', 'Save the prices of %V1% row(s) effective %V2%?')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmProductPriceLevels_4', 'The rounding table is not complete: please set up rounding first.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmPromotionPrice_2', 'A line holds only one of customer, customer group or delivery run.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmPromotionPrice_5', 'A line holds either a product or a product group, not both.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmPromotionPrice_6', 'The alternative items entered will be removed. Continue?')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmPromotionPrice_12', 'A product style cannot be given on a line that already has a product or a product group.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmRounding_1', 'Please choose a rounding direction for every digit.')
 GO
 
 -- ---------------------------------------------------------------- Grid configurations of the listings and grids the jobs open

@@ -88,7 +88,7 @@ Public Class clsDefaultValueVar
 
             'Load prefs for the first time or refresh here
             'Get dataview of prefs stored to db
-            Dim lngParamID As Long = clsParamVar.GetClass(typConnection, "CLIENT_PREFERENCES_GROUPNAME", LANTAVIA.Enums.ReturnTypes.ID, sGroupName, False).ID
+            Dim lngParamID As Long = clsParamVar.GetClass(typConnection, "CLIENT_PREFERENCES_GROUPNAME", LANTAVIA.Enums.ReturnTypes.Code, sGroupName, False).ID
             dvPrefs = clsClientPreferences.GetClientPreferencesDataview(typConnection, lngParamID, True)
 
             ' Create an object to hold cache info

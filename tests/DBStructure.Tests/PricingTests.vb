@@ -118,7 +118,7 @@ Public Class PricingTests
         dtvBreaks.Table.Rows.Add(1D, "", 0D, 3D)
         dtvBreaks.Table.Rows.Add(10D, "", 0D, 2.5D)
         Dim sSaved As String = Click(frmPricing, "btnSave")
-        Assert.Contains("stdSaved", sSaved)
+        Assert.Contains("The record has been saved.", sSaved)
         Assert.Equal(1, Rows("SELECT * FROM [PricingHeader]").Count)
 
         Dim frmAgain As DBStructure.frmPricing = Open(Of DBStructure.frmPricing)("mnupricing_entry")
@@ -143,7 +143,7 @@ Public Class PricingTests
         Ctl(Of LANTAVIA_DX_Controls.LANTAVIA_DX_Textbox_Advanced)(frmPromotion, "txtCustomer").PopulateDetails(lDebtorID)
         Ctl(Of LANTAVIA_DX_Controls.LANTAVIA_DX_Textbox_Advanced)(frmPromotion, "txtProduct").PopulateDetails(lProductID)
         Ctl(Of Control)(frmPromotion, "txtDiscount").Text = "5"
-        Assert.Contains("stdSaved", Click(frmPromotion, "btnSave"))
+        Assert.Contains("The record has been saved.", Click(frmPromotion, "btnSave"))
         Dim drwSaved As DataRow = Rows("SELECT * FROM [PromotionPrice]").Cast(Of DataRow).Single
         Assert.Equal({lDebtorID, lProductID}, {CLng(drwSaved("CustomerID")), CLng(drwSaved("ProductID"))})
 
@@ -163,16 +163,17 @@ Public Class PricingTests
     Public Sub PriceLevel_RefusesLevelsOutOfSequence_SavesAndReloadsThem()
         Dim frmLevels As DBStructure.frmPriceLevel = Open(Of DBStructure.frmPriceLevel)("mnupricelevel")
         Dim dtbLevels As DataTable = Grid(frmLevels, "grdPriceLevel").Table
-        dtbLevels.Rows.Clear()
-        Dim drwRetail As DataRow = dtbLevels.Rows.Add()
+        ' The seeded MAX_PRICE_LEVEL preference (group PRICE_LEVEL) gives a new database its blank row to type in.
+        Assert.Equal(1, dtbLevels.Rows.Count)
+        Dim drwRetail As DataRow = dtbLevels.Rows(0)
         drwRetail("Code") = "RETAIL" : drwRetail("Description") = "Retail" : drwRetail("DiscountLevel") = 1 : drwRetail("DefaultDiscount") = 0
         Dim drwTrade As DataRow = dtbLevels.Rows.Add()
         drwTrade("Code") = "TRADE" : drwTrade("Description") = "Trade" : drwTrade("DiscountLevel") = 3 : drwTrade("DefaultDiscount") = 10
-        Assert.Contains("frmPriceLevel_1", Click(frmLevels, "btnSave"))
+        Assert.Contains("The price levels must be numbered in sequence, without gaps.", Click(frmLevels, "btnSave"))
         Assert.Equal(0, Rows("SELECT * FROM [PriceLevel]").Count)
 
         drwTrade("DiscountLevel") = 2
-        Assert.Contains("stdSaved", Click(frmLevels, "btnSave"))
+        Assert.Contains("The record has been saved.", Click(frmLevels, "btnSave"))
         Dim frmAgain As DBStructure.frmPriceLevel = Open(Of DBStructure.frmPriceLevel)("mnupricelevel")
         Assert.Equal({"RETAIL:1", "TRADE:2"}, Grid(frmAgain, "grdPriceLevel").Cast(Of DataRowView).Where(Function(r) r("Code").ToString <> "").Select(Function(r) r("Code").ToString & ":" & r("DiscountLevel").ToString))
     End Sub
@@ -184,14 +185,14 @@ Public Class PricingTests
         Dim dtvPriority As DataView = Grid(frmPriority, "grdPricingMethodPriority")
         Assert.Equal(2, dtvPriority.Count)
         dtvPriority(0)("Priority") = 3
-        Assert.Contains("frmPricingMethodPriority_1", Click(frmPriority, "btnSave"))
+        Assert.Contains("The priorities must be numbered in sequence, without gaps.", Click(frmPriority, "btnSave"))
         ' Mono's DataView does not re-sort rows changed under the Sort that the refusal left set: a new screen.
         frmPriority.Close()
         frmPriority = Open(Of DBStructure.frmPricingMethodPriority)("mnupricingmethodpriority_edit")
         dtvPriority = Grid(frmPriority, "grdPricingMethodPriority")
         dtvPriority.Table.Select("[Code] = 'CONTRACT'")(0)("Priority") = 2
         dtvPriority.Table.Select("[Code] = 'LEVEL'")(0)("Priority") = 1
-        Assert.Contains("stdSaved", Click(frmPriority, "btnSave"))
+        Assert.Contains("The record has been saved.", Click(frmPriority, "btnSave"))
         Assert.Equal({"LEVEL", "CONTRACT"}, Rows("SELECT [Code] FROM [PricingMethodPriority] ORDER BY [Priority]").Cast(Of DataRow).Select(Function(r) r(0).ToString))
     End Sub
 
@@ -200,13 +201,13 @@ Public Class PricingTests
         Dim lUpID As Long = Exec("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('ROUNDING_DIRECTION', 'UP', 'Up', @Up)", New Hashtable From {{"@Up", CInt(enumRoundingDirection.Up)}})
         Dim frmRounding As DBStructure.frmRounding = Open(Of DBStructure.frmRounding)("mnurounding")
         Dim dtvRounding As DataView = Grid(frmRounding, "grdRounding")
-        Assert.Contains("frmRounding_1", Click(frmRounding, "btnSave"))
+        Assert.Contains("Please choose a rounding direction for every digit.", Click(frmRounding, "btnSave"))
         For Each drvDigit As DataRowView In dtvRounding
             drvDigit("DirectionID") = lUpID
             drvDigit("DirectionCode") = "UP"
             drvDigit("NearestValue") = If(CInt(drvDigit("Digit")) < 5, 0, 10)
         Next
-        Assert.Contains("stdSaved", Click(frmRounding, "btnSave"))
+        Assert.Contains("The record has been saved.", Click(frmRounding, "btnSave"))
         Dim frmAgain As DBStructure.frmRounding = Open(Of DBStructure.frmRounding)("mnurounding")
         Assert.Equal(Enumerable.Range(0, 10).Select(Function(i) i & ":UP:" & If(i < 5, 0, 10)), Grid(frmAgain, "grdRounding").Cast(Of DataRowView).Take(10).Select(Function(r) r("Digit").ToString & ":" & r("DirectionCode").ToString & ":" & r("NearestValue").ToString))
     End Sub
@@ -235,7 +236,7 @@ Public Class PricingTests
                                                                       End Sub
         Dim frmPrefs As DBStructure.frmClientPreferences = Open("mnuclientpreferences", actGroup)
         Ctl(Of Control)(frmPrefs, "txtDefault_ROUND_DIGITS").Text = "2"
-        Assert.Contains("stdSaved", Click(frmPrefs, "btnSave"))
+        Assert.Contains("The record has been saved.", Click(frmPrefs, "btnSave"))
         frmPrefs.Close()
         Assert.Equal("2", Open("mnuclientpreferences", actGroup).Controls.Find("txtDefault_ROUND_DIGITS", True)(0).Text)
 
@@ -243,12 +244,12 @@ Public Class PricingTests
         Dim frmUser As DBStructure.frmClientPreferencesUser = Open(Of DBStructure.frmClientPreferencesUser)("mnuclientpreferencesuser_edit")
         Assert.Equal("2", Ctl(Of Control)(frmUser, "txtDefault_ROUND_DIGITS").Text)
         Ctl(Of Control)(frmUser, "txtDefault_ROUND_DIGITS").Text = "3"
-        Assert.Contains("stdSaved", Click(frmUser, "btnSave"))
+        Assert.Contains("The record has been saved.", Click(frmUser, "btnSave"))
         Assert.Equal({3L}, Rows("SELECT [DefaultID] FROM [ClientPreferences] WHERE [FieldName] = 'ROUND_DIGITS'").Cast(Of DataRow).Select(Function(r) CLng(r(0))))
 
         ' The values listing shows every saved preference with its group.
         Dim frmValues As DBStructure.frmClientPrefValuesListing = Open(Of DBStructure.frmClientPrefValuesListing)("mnuclientprefvalues_listing")
-        Assert.Equal({"ROUND_DIGITS:ROUNDING:Rounding digits"}, Grid(frmValues, "dgListing").Cast(Of DataRowView).Select(Function(r) r("FieldName").ToString & ":" & r("GroupNameCode").ToString & ":" & r("Description").ToString))
+        Assert.Equal({"MAX_PRICE_LEVEL:PRICE_LEVEL:Maximum number of price levels", "ROUND_DIGITS:ROUNDING:Rounding digits"}, Grid(frmValues, "dgListing").Cast(Of DataRowView).Select(Function(r) r("FieldName").ToString & ":" & r("GroupNameCode").ToString & ":" & r("Description").ToString))
     End Sub
 
     <Fact>
@@ -258,7 +259,7 @@ Public Class PricingTests
                                                                                                       frm.StandardNumeric = True
                                                                                                   End Sub)
         Ctl(Of Control)(frmValue, "txtStandard").Text = "abc"
-        Assert.Contains("stdNotNumeric", Click(frmValue, "btnSave"))
+        Assert.Contains("Quantity must be a number.", Click(frmValue, "btnSave"))
         Ctl(Of Control)(frmValue, "txtStandard").Text = "007"
         Click(frmValue, "btnSave")
         Assert.Equal("7", frmValue.StandardValue)
@@ -266,7 +267,7 @@ Public Class PricingTests
 
         Dim frmNumber As DBStructure.frmNumberSelection = Open(Of DBStructure.frmNumberSelection)("mnunumberselection", Sub(frm) frm.MaximumNumber = 10)
         Ctl(Of Control)(frmNumber, "txtNumber").Text = "11"
-        Assert.Contains("stdNumberInvalid", Click(frmNumber, "btnSave"))
+        Assert.Contains("The number is outside the allowed range.", Click(frmNumber, "btnSave"))
         Ctl(Of Control)(frmNumber, "txtNumber").Text = "4"
         Click(frmNumber, "btnSave")
         Assert.True(frmNumber.Successful)
