@@ -56,7 +56,7 @@ Friend Module Mod_Start
             .CentralHandler = gchlHandler
         }
         gtypConnection = DBStructure.clsCommonFunctions.InitialiseConnectionVar(gchlHandler, gchlHandler.DatabaseObject, gchlHandler.MultiLingualObject, gprmParam)
-        DBStructure.Mod_GlobalVariables.Initialise(Nothing, gtypConnection)
+        DBStructure.Mod_GlobalVariables.Initialise(New ClientSpecificInterface.Library(gtypConnection), gtypConnection)
 
         gsecSecurity = New BrataTec.SecurityClass(gchlHandler)
         gchlHandler.SecurityObject = gsecSecurity

@@ -2981,3 +2981,32 @@ INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Format], [Position
 INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Position], [ColWidth]) VALUES ('grdPricingAuditLog_Listing', 'Description', 'Change', 3, 300)
 INSERT INTO [GridInfo] ([Name], [DBFieldName], [HeaderText], [Position], [ColWidth]) VALUES ('grdPricingAuditLog_Listing', 'SourcePCName', 'Computer', 4, 100)
 GO
+
+-- Client general ledger control accounts (ClientSpecificInterface.clsGeneralLedger): one row a
+-- control account, by Code (TRADE_DEBTOR, TRADE_CREDITOR, CREDITOR_TAX, CREDITOR_DISC,
+-- CREDITOR_SERVICE, FOREIGN_CURRENCY_ROUNDING with KeyID 0; TRADE_DEBTOR_CUSTGROUP,
+-- TRADE_CREDITOR_CREDGROUP by group, TRADE_DEBTOR_FOREIGN, TRADE_CREDITOR_FOREIGN by currency,
+-- SALES_LOCATION by depot, ACCUMULATED_DEPRECIATION by asset category, each ID in KeyID).
+-- The creditor invoice distribution lines leave out the trade creditor line by these.
+CREATE TABLE [FMS_GL_ControlAccount] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(100) NOT NULL,
+    [KeyID] bigint NOT NULL DEFAULT 0,
+    [GL_AccountID] bigint NOT NULL DEFAULT 0,
+    [GL_LocationID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_CreditorInvoiceDist] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CreditorInvoiceID] bigint NOT NULL DEFAULT 0,
+    [GL_AccountID] bigint NOT NULL DEFAULT 0,
+    [GL_LocationID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NULL,
+    [Amount] decimal(18,6) NOT NULL DEFAULT 0,
+    [ForeignAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [TaxInclAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [TaxID] bigint NOT NULL DEFAULT 0,
+    [CurrencyID] bigint NOT NULL DEFAULT 0
+)
+GO

@@ -1,0 +1,34 @@
+Imports Client
+
+''' <summary>
+''' Finance (job 26) through the client's general ledger, which the client's start hands to
+''' DBStructure: a creditor invoice's distribution lines without its trade creditor line.
+''' </summary>
+Public Class GeneralLedgerTests
+
+    <Fact>
+    Public Sub CreditorInvoiceDistribution_LeavesOutTheClientsTradeCreditorLine_AndGivesNoQueryWithoutOne()
+        Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
+        For Each sFile As String In {".sqlite", ".sqlite-wal", ".sqlite-shm"}
+            File.Delete(Path.Combine(Environment.CurrentDirectory, "GeneralLedgerTest" & sFile))
+        Next
+        Dim typServerInfo As New IniFile.cls_ServerInfo
+        typServerInfo.Databases.Add(New IniFile.cls_Database With {.ClientIPAddress = "127.0.0.1", .DatabaseName = "GeneralLedgerTest"})
+        Assert.True(New IniFile.Processor(New CentralHandlerLibrary.Handler("Test", True, 0, False, "", "")).WriteIniFile(typServerInfo))
+        Assert.True(Mod_Start.Initialise())
+        gchlHandler.SuppressMessages = True
+
+        With gtypConnection.dbcConnector
+            Assert.Equal("", DBStructure.clsCreditorInvoiceDistribution.GetSQL_FMS_CreditorInvoiceDist(1, gtypConnection, True))
+
+            Assert.True(.ExecSQL("INSERT INTO [FMS_GL_ControlAccount] ([Code], [KeyID], [GL_AccountID], [GL_LocationID]) VALUES ('TRADE_CREDITOR', 0, @Account, @Location)",
+                                 New Hashtable From {{"@Account", 7}, {"@Location", 3}}))
+            For Each sLine As String In {"7,3,'Trade creditor'", "8,3,'Freight'", "7,4,'Trade creditor elsewhere'"}
+                Assert.True(.ExecSQL("INSERT INTO [FMS_CreditorInvoiceDist] ([CreditorInvoiceID], [GL_AccountID], [GL_LocationID], [Description]) VALUES (1," & sLine & ")"))
+            Next
+            Dim sSQL As String = DBStructure.clsCreditorInvoiceDistribution.GetSQL_FMS_CreditorInvoiceDist(1, gtypConnection, True)
+            Assert.Equal({"Freight", "Trade creditor elsewhere"}, .GetDataSet(sSQL).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r("Description").ToString))
+        End With
+    End Sub
+
+End Class
