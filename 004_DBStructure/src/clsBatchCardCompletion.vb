@@ -25,13 +25,13 @@ Public Class clsBatchCardCompletion
             sSQL &= "        , dbo.ConvertToProductUOM(COMP.ProductID, COMP.UOMID, COMP.ActualQty) AS [ActualQty] "
             sSQL &= "        FROM [VALLATRO_BatchCardCompletion] COMP "
             sSQL &= "        CROSS APPLY [dbo].[GetCompletionShiftDetails](COMP.CompletionDate, COMP.ShiftID) AS SHIFTDATE "
-            sSQL &= "        WHERE COMP.[BatchCardID] = " & lBatchCardID
+            sSQL &= "        WHERE COMP.[BatchCardID] = @BatchCardID "
             If bExcludeReversed Then sSQL &= " AND COMP.[IsReversed] = 0 AND COMP.[ReverseCompletionID] = 0 "
             If Not bIncludeNonPositive Then sSQL &= " AND COMP.[ActualQty] > 0 "
             sSQL &= " ) AS CompLines "
             sSQL &= " GROUP BY [ShiftID], [WorkCentreID], [ShiftStartDateTime] "
             sSQL &= " ORDER BY MIN([ShiftStartDateTime]) "
-            dtsCompletions = typConnection.dbcConnector.GetDataSet(sSQL)
+            dtsCompletions = typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@BatchCardID", lBatchCardID}})
             If typConnection.dbcConnector.DatasetIsEmpty(dtsCompletions) = TrueFalseErrorType.Error Then
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
             End If

@@ -19,8 +19,8 @@ Public Class clsBatchCardProcLine
             If bIncludeReferences Then sSQL &= ", PRD.[Code] AS [ReferenceCode], PRD.[LongDescription] AS [ReferenceDesc] "
             sSQL &= " FROM [VALLATRO_BatchCardProcLine] BPL "
             If bIncludeReferences Then sSQL &= " LEFT JOIN [Product] PRD ON PRD.[ID] = BPL.[ProductID] "
-            sSQL &= " WHERE BPL.[BatchCardID] = " & lBatchCardID & " ORDER BY BPL.[LineNumber] "
-            Dim dtsLines As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+            sSQL &= " WHERE BPL.[BatchCardID] = @BatchCardID ORDER BY BPL.[LineNumber] "
+            Dim dtsLines As DataSet = typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@BatchCardID", lBatchCardID}})
             If typConnection.dbcConnector.DatasetIsEmpty(dtsLines) <> TrueFalseErrorType.Error Then Return New DataView(dtsLines.Tables(0))
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
         Catch ex As Exception
@@ -63,17 +63,26 @@ Public Class clsBatchCardProcLine
     Public Shared Function SaveBatchCardProcLines(ByVal typBatchCard As cls_VALLATRO_BatchCard, ByVal typConnection As IConnectionVars) As Boolean
         Try
             If typBatchCard.BatchProcLines Is Nothing Then Return True
-            Dim sSQL As String = " DELETE FROM [VALLATRO_BatchCardProcLine] WHERE [BatchCardID] = " & typBatchCard.ID & vbNewLine
+            Dim htParameters As New Hashtable From {{"@BatchCardID", typBatchCard.ID}}
+            Dim sSQL As String = " DELETE FROM [VALLATRO_BatchCardProcLine] WHERE [BatchCardID] = @BatchCardID " & vbNewLine
+            Dim iLine As Integer = 0
             For Each typLine As cls_VALLATRO_BatchCardProcLine In typBatchCard.BatchProcLines
                 If typLine Is Nothing Then Continue For
                 typLine.BatchCardID = typBatchCard.ID
+                iLine += 1
                 With typLine
                     sSQL &= " INSERT INTO [VALLATRO_BatchCardProcLine] ([BatchCardID], [LineNumber], [LineTypeID], [Description], [BlockText], [ProductID], [CommentID], [Quantity]) VALUES ("
-                    sSQL &= .BatchCardID & ", " & .LineNumber & ", " & .LineTypeID & ", " & typConnection.dbcConnector.Str2SQL(.Description) & ", " & typConnection.dbcConnector.Str2SQL(.BlockText)
-                    sSQL &= ", " & .ProductID & ", " & .CommentID & ", " & CStr(.Quantity) & ") " & vbNewLine
+                    sSQL &= String.Format("@BatchCardID, @LineNumber{0}, @LineTypeID{0}, @Description{0}, @BlockText{0}, @ProductID{0}, @CommentID{0}, @Quantity{0}) ", iLine) & vbNewLine
+                    htParameters("@LineNumber" & iLine) = .LineNumber
+                    htParameters("@LineTypeID" & iLine) = .LineTypeID
+                    htParameters("@Description" & iLine) = If(.Description, "")
+                    htParameters("@BlockText" & iLine) = If(.BlockText, "")
+                    htParameters("@ProductID" & iLine) = .ProductID
+                    htParameters("@CommentID" & iLine) = .CommentID
+                    htParameters("@Quantity" & iLine) = .Quantity
                 End With
             Next
-            Dim bOK As Boolean = typConnection.dbcConnector.ExecTransaction(sSQL)
+            Dim bOK As Boolean = typConnection.dbcConnector.ExecTransaction(sSQL, htParameters)
             If Not bOK Then typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
             Return bOK
         Catch ex As Exception

@@ -35,7 +35,8 @@ Public Class clsConsignmentLine
                                                ByVal eTable As EnumConsignmentLineTable, ByVal bIncludeItemLines As Boolean) As cls_TMS_ConsignmentLine()
         Dim lstLines As New List(Of cls_TMS_ConsignmentLine)
         Try
-            Dim dtsLines As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_TMS_ConsignmentLine(" WHERE L.[ConsignmentID] = " & lConsignmentID, typConnection, eTable))
+            Dim htParameters As New Hashtable From {{"@ConsignmentID", lConsignmentID}}
+            Dim dtsLines As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_TMS_ConsignmentLine(" WHERE L.[ConsignmentID] = @ConsignmentID", typConnection, htParameters, eTable), "Table", htParameters)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsLines)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
@@ -57,9 +58,9 @@ Public Class clsConsignmentLine
 
     ''' <summary>
     ''' The lines with their commodity code and description in the current language. sCondition is
-    ''' appended as it stands and names the line table as L.
+    ''' appended as it stands and names the line table as L. The language ID goes into htParameters.
     ''' </summary>
-    Public Shared Function GetSQL_TMS_ConsignmentLine(ByVal sCondition As String, ByVal typConnection As IConnectionVars,
+    Public Shared Function GetSQL_TMS_ConsignmentLine(ByVal sCondition As String, ByVal typConnection As IConnectionVars, ByVal htParameters As Hashtable,
                                                       Optional ByVal eTable As EnumConsignmentLineTable = EnumConsignmentLineTable.ConsignmentLine) As String
         Dim sSQL As String = ""
         Try
@@ -73,7 +74,8 @@ Public Class clsConsignmentLine
             End If
             sSQL &= " LEFT JOIN [Param] AS [CommodityParam] ON L.[CommodityID] = [CommodityParam].[ID] "
             sSQL &= " LEFT JOIN [Param_ML] AS [CommodityParam_ML] ON [CommodityParam_ML].[ParamID] = [CommodityParam].[ID] "
-            sSQL &= " AND [CommodityParam_ML].[LanguageID] = " & sysInfo.CurrentLanguageID
+            sSQL &= " AND [CommodityParam_ML].[LanguageID] = @LanguageID "
+            htParameters("@LanguageID") = sysInfo.CurrentLanguageID
             sSQL &= " " & sCondition
             sSQL &= " ORDER BY L.[ID] "
         Catch ex As Exception
@@ -187,9 +189,10 @@ Public Class clsConsignmentLine
 
     ''' <summary>
     ''' The insert of one line. sConsignmentIDSQL, when given, is placed as SQL text in place of the
-    ''' line's ConsignmentID (for example "@ConsignmentID" inside a batch).
+    ''' line's ConsignmentID (for example "@ConsignmentID" inside a batch). With htParameters the
+    ''' values are taken as parameters, else they are written into the text.
     ''' </summary>
-    Public Shared Function GetSQL_Insert_TMS_ConsignmentLine(ByVal typTMS_ConsignmentLine As cls_TMS_ConsignmentLine, ByVal typConnection As IConnectionVars, Optional ByVal sConsignmentIDSQL As String = "") As String
+    Public Shared Function GetSQL_Insert_TMS_ConsignmentLine(ByVal typTMS_ConsignmentLine As cls_TMS_ConsignmentLine, ByVal typConnection As IConnectionVars, Optional ByVal sConsignmentIDSQL As String = "", Optional ByVal htParameters As Hashtable = Nothing) As String
         Dim sSQL As String = ""
         Try
             With typTMS_ConsignmentLine
@@ -197,10 +200,13 @@ Public Class clsConsignmentLine
                 sSQL &= " VALUES ( "
                 If sConsignmentIDSQL.Length > 0 Then
                     sSQL &= " " & sConsignmentIDSQL & " "
+                ElseIf htParameters IsNot Nothing Then
+                    sSQL &= " @ConsignmentID "
+                    htParameters("@ConsignmentID") = .ConsignmentID
                 Else
                     sSQL &= " " & .ConsignmentID & " "
                 End If
-                sSQL &= ", " & String.Join(", ", ValueList(typTMS_ConsignmentLine, typConnection))
+                sSQL &= ", " & String.Join(", ", ValueList(typTMS_ConsignmentLine, typConnection, htParameters))
                 sSQL &= " ) " & vbNewLine
             End With
         Catch ex As Exception
@@ -212,17 +218,19 @@ Public Class clsConsignmentLine
 
     ''' <summary>
     ''' Rewrites every stored column of the line, keyed by its ID. ConsignmentID is not changed.
+    ''' The values go into htParameters.
     ''' </summary>
-    Public Shared Function GetSQL_Update_TMS_ConsignmentLine(ByVal typTMS_ConsignmentLine As cls_TMS_ConsignmentLine, ByVal typConnection As IConnectionVars) As String
+    Public Shared Function GetSQL_Update_TMS_ConsignmentLine(ByVal typTMS_ConsignmentLine As cls_TMS_ConsignmentLine, ByVal typConnection As IConnectionVars, ByVal htParameters As Hashtable) As String
         Dim sSQL As String = ""
         Try
             Dim arrColumns() As String = ColumnList().Split(","c).Select(Function(s) s.Trim).Where(Function(s) s <> "").ToArray
-            Dim lstValues As List(Of String) = ValueList(typTMS_ConsignmentLine, typConnection)
+            Dim lstValues As List(Of String) = ValueList(typTMS_ConsignmentLine, typConnection, htParameters)
             sSQL = " UPDATE [TMS_ConsignmentLine] SET "
             For iCol As Integer = 0 To arrColumns.Length - 1
                 sSQL &= If(iCol = 0, " ", ", ") & arrColumns(iCol) & " = " & lstValues(iCol)
             Next
-            sSQL &= " WHERE [ID] = " & typTMS_ConsignmentLine.ID & vbNewLine
+            sSQL &= " WHERE [ID] = @ID " & vbNewLine
+            htParameters("@ID") = typTMS_ConsignmentLine.ID
         Catch ex As Exception
             sSQL = "EXEC LogCriticalError '" & System.Reflection.MethodBase.GetCurrentMethod.Name & "'"
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
@@ -247,12 +255,17 @@ Public Class clsConsignmentLine
 
     ''' <summary>
     ''' The values as SQL literals in ColumnList order. Numbers are written with a full stop as
-    ''' decimal separator.
+    ''' decimal separator. With htParameters the list holds parameter names (@Value0, @Value1, ...)
+    ''' and the values go into htParameters.
     ''' </summary>
-    Private Shared Function ValueList(ByVal typLine As cls_TMS_ConsignmentLine, ByVal typConnection As IConnectionVars) As List(Of String)
+    Private Shared Function ValueList(ByVal typLine As cls_TMS_ConsignmentLine, ByVal typConnection As IConnectionVars, Optional ByVal htParameters As Hashtable = Nothing) As List(Of String)
         Dim lstValues As New List(Of String)
-        Dim AddText = Sub(sValue As String) lstValues.Add(typConnection.dbcConnector.Str2SQL(If(sValue, "")))
-        Dim AddNum = Sub(oValue As Object) lstValues.Add(Convert.ToString(oValue, Globalization.CultureInfo.InvariantCulture))
+        Dim AddParameter = Sub(oValue As Object)
+                               htParameters("@Value" & lstValues.Count) = oValue
+                               lstValues.Add("@Value" & lstValues.Count)
+                           End Sub
+        Dim AddText = Sub(sValue As String) If htParameters Is Nothing Then lstValues.Add(typConnection.dbcConnector.Str2SQL(If(sValue, ""))) Else AddParameter(If(sValue, ""))
+        Dim AddNum = Sub(oValue As Object) If htParameters Is Nothing Then lstValues.Add(Convert.ToString(oValue, Globalization.CultureInfo.InvariantCulture)) Else AddParameter(oValue)
         With typLine
             AddText(.LineNumber) : AddText(.Reference) : AddNum(.ProductID) : AddText(.Description) : AddNum(.CommodityID)
             AddNum(.Items) : AddNum(.Pallets) : AddNum(.PalletTypeID) : AddNum(.PalletSpaces)
@@ -273,9 +286,10 @@ Public Class clsConsignmentLine
         Return lstValues
     End Function
 
-    Public Shared Function GetSQL_Delete_TMS_ConsignmentLine(ByVal lConsignmentLineID As Long, ByVal typConnection As IConnectionVars) As String
-        Return " DELETE FROM [TMS_ConsignmentLineDG] WHERE [ConsignmentLineID] = " & lConsignmentLineID & vbNewLine &
-               " DELETE FROM [TMS_ConsignmentLine] WHERE [ID] = " & lConsignmentLineID & vbNewLine
+    Public Shared Function GetSQL_Delete_TMS_ConsignmentLine(ByVal lConsignmentLineID As Long, ByVal typConnection As IConnectionVars, ByVal htParameters As Hashtable) As String
+        htParameters("@ConsignmentLineID") = lConsignmentLineID
+        Return " DELETE FROM [TMS_ConsignmentLineDG] WHERE [ConsignmentLineID] = @ConsignmentLineID " & vbNewLine &
+               " DELETE FROM [TMS_ConsignmentLine] WHERE [ID] = @ConsignmentLineID " & vbNewLine
     End Function
 #End Region
 
@@ -291,7 +305,8 @@ Public Class clsConsignmentLine
         Try
             If typConsignment.DeletedLines IsNot Nothing Then
                 For Each lDeletedID As Long In typConsignment.DeletedLines
-                    If lDeletedID > 0 AndAlso Not typConnection.dbcConnector.ExecTransaction(GetSQL_Delete_TMS_ConsignmentLine(lDeletedID, typConnection)) Then Return False
+                    Dim htParameters As New Hashtable
+                    If lDeletedID > 0 AndAlso Not typConnection.dbcConnector.ExecTransaction(GetSQL_Delete_TMS_ConsignmentLine(lDeletedID, typConnection, htParameters), htParameters) Then Return False
                 Next
             End If
 
@@ -299,10 +314,11 @@ Public Class clsConsignmentLine
 
             For Each typLine As cls_TMS_ConsignmentLine In typConsignment.ConsignmentLines
                 typLine.ConsignmentID = typConsignment.ID
+                Dim htParameters As New Hashtable
                 If typLine.ID > 0 Then
-                    If Not typConnection.dbcConnector.ExecTransaction(GetSQL_Update_TMS_ConsignmentLine(typLine, typConnection)) Then Return False
+                    If Not typConnection.dbcConnector.ExecTransaction(GetSQL_Update_TMS_ConsignmentLine(typLine, typConnection, htParameters), htParameters) Then Return False
                 Else
-                    If Not typConnection.dbcConnector.ExecTransaction(GetSQL_Insert_TMS_ConsignmentLine(typLine, typConnection)) Then Return False
+                    If Not typConnection.dbcConnector.ExecTransaction(GetSQL_Insert_TMS_ConsignmentLine(typLine, typConnection, "", htParameters), htParameters) Then Return False
                     ' Read straight after its own insert, before any other statement runs.
                     typLine.ID = typConnection.dbcConnector.Identity()
                 End If

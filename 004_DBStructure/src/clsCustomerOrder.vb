@@ -452,16 +452,17 @@ Partial Public Class clsCustomerOrder
     ''' too; lines and charges are loaded by their own classes.
     ''' </summary>
     Public Shared Function GetCustomerOrder(ByVal lCustomerOrderID As Long, ByVal typConnection As IConnectionVars, Optional ByVal bHeaderOnly As Boolean = False) As cls_CustomerOrder
-        Return GetCustomerOrder(" WHERE [ID] = " & lCustomerOrderID, typConnection, bHeaderOnly)
+        Return GetCustomerOrder(" WHERE [ID] = @CustomerOrderID", typConnection, bHeaderOnly, New Hashtable From {{"@CustomerOrderID", lCustomerOrderID}})
     End Function
 
     ''' <summary>
     ''' The first order sSearchClause (with its own WHERE) selects; a blank order when none does.
+    ''' htParameters holds the values of the clause's parameters.
     ''' </summary>
-    Public Shared Function GetCustomerOrder(ByVal sSearchClause As String, ByVal typConnection As IConnectionVars, Optional ByVal bHeaderOnly As Boolean = False) As cls_CustomerOrder
+    Public Shared Function GetCustomerOrder(ByVal sSearchClause As String, ByVal typConnection As IConnectionVars, Optional ByVal bHeaderOnly As Boolean = False, Optional ByVal htParameters As Hashtable = Nothing) As cls_CustomerOrder
         Dim typCustomerOrder As New cls_CustomerOrder
         Try
-            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_CustomerOrder(typConnection, sSearchClause))
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_CustomerOrder(typConnection, sSearchClause), "Table", htParameters)
             Dim lstOrders As List(Of cls_CustomerOrder) = Populate_CustomerOrderList(dtsDataset, typConnection)
             If lstOrders.Count = 0 Then Return typCustomerOrder
             typCustomerOrder = lstOrders(0)
@@ -507,7 +508,7 @@ Partial Public Class clsCustomerOrder
     Public Shared Sub PopulateWarehouse(ByVal typCustomerOrder As cls_CustomerOrder, ByVal typConnection As IConnectionVars)
         Try
             typCustomerOrder._WarehouseInStocktake = False
-            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet("SELECT InStocktake, ParentWarehouseID FROM WMS_Warehouse WHERE ID = " & typCustomerOrder.WarehouseID)
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet("SELECT InStocktake, ParentWarehouseID FROM WMS_Warehouse WHERE ID = @WarehouseID", "Table", New Hashtable From {{"@WarehouseID", typCustomerOrder.WarehouseID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType._Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
@@ -526,7 +527,7 @@ Partial Public Class clsCustomerOrder
     ''' <summary>The order's OperationalStatusID (0 when there is no such order).</summary>
     Public Shared Function GetCustomerOrderStatus(ByVal lCustomerOrderID As Long, ByVal typConnection As IConnectionVars) As Long
         Try
-            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet("SELECT OperationalStatusID FROM CustomerOrder WHERE ID = " & lCustomerOrderID)
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet("SELECT OperationalStatusID FROM CustomerOrder WHERE ID = @CustomerOrderID", "Table", New Hashtable From {{"@CustomerOrderID", lCustomerOrderID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType._Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
@@ -654,7 +655,7 @@ Partial Public Class clsCustomerOrder
     ''' <summary>The order's number as OrderNo-BackOrderNo ("" when there is no such order).</summary>
     Public Shared Function GetCustomerOrderNumber(ByVal lCustomerOrderID As Long, ByVal typConnection As IConnectionVars) As String
         Try
-            Dim dtsOrder As DataSet = typConnection.dbcConnector.GetDataSet("SELECT [OrderNo], [BackOrderNo] FROM [CustomerOrder] WHERE [ID] = " & lCustomerOrderID)
+            Dim dtsOrder As DataSet = typConnection.dbcConnector.GetDataSet("SELECT [OrderNo], [BackOrderNo] FROM [CustomerOrder] WHERE [ID] = @CustomerOrderID", "Table", New Hashtable From {{"@CustomerOrderID", lCustomerOrderID}})
             If typConnection.dbcConnector.DatasetIsEmpty(dtsOrder) = TrueFalseErrorType.False Then
                 With dtsOrder.Tables(0).Rows(0)
                     Return .Item("OrderNo").ToString & If(.Item("BackOrderNo").ToString = "", "", "-" & .Item("BackOrderNo").ToString)

@@ -8,8 +8,9 @@ Imports LANTAVIA.Enums
 ''' </summary>
 Public Class clsDebtorGLAccount
 
-    Public Shared Function GetSQL_Delete_DebtorGLAccount(ByVal lDebtorID As Long, ByVal typConnection As IConnectionVars) As String
-        Return " DELETE FROM [DebtorGLAccount] WHERE [DebtorID] = " & lDebtorID & vbNewLine
+    Public Shared Function GetSQL_Delete_DebtorGLAccount(ByVal lDebtorID As Long, ByVal typConnection As IConnectionVars, ByVal htParameters As Hashtable) As String
+        htParameters("@DebtorID") = lDebtorID
+        Return " DELETE FROM [DebtorGLAccount] WHERE [DebtorID] = @DebtorID " & vbNewLine
     End Function
 
     ''' <summary>
@@ -17,14 +18,19 @@ Public Class clsDebtorGLAccount
     ''' </summary>
     Public Shared Function SaveDebtorGLAccounts(ByVal typDebtor As cls_Debtor, ByVal typConnection As IConnectionVars) As Boolean
         Try
-            Dim sSQL As String = GetSQL_Delete_DebtorGLAccount(typDebtor.ID, typConnection)
+            Dim htParameters As New Hashtable
+            Dim sSQL As String = GetSQL_Delete_DebtorGLAccount(typDebtor.ID, typConnection, htParameters)
             If typDebtor.DebtorGLAccounts IsNot Nothing Then
+                Dim iLine As Integer = 0
                 For Each typGLAccount As cls_DebtorGLAccount In typDebtor.DebtorGLAccounts
                     typGLAccount.DebtorID = typDebtor.ID
-                    sSQL &= " INSERT INTO [DebtorGLAccount] ([DebtorID], [GLAccountID], [GLLocationID]) VALUES (" & typGLAccount.DebtorID & ", " & typGLAccount.GLAccountID & ", " & typGLAccount.GLLocationID & ") " & vbNewLine
+                    iLine += 1
+                    sSQL &= " INSERT INTO [DebtorGLAccount] ([DebtorID], [GLAccountID], [GLLocationID]) VALUES (@DebtorID, @GLAccountID" & iLine & ", @GLLocationID" & iLine & ") " & vbNewLine
+                    htParameters("@GLAccountID" & iLine) = typGLAccount.GLAccountID
+                    htParameters("@GLLocationID" & iLine) = typGLAccount.GLLocationID
                 Next
             End If
-            Dim bOK As Boolean = typConnection.dbcConnector.ExecTransaction(sSQL)
+            Dim bOK As Boolean = typConnection.dbcConnector.ExecTransaction(sSQL, htParameters)
             If Not bOK Then typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
             Return bOK
         Catch ex As Exception

@@ -18,7 +18,7 @@ Public Class clsDocumentAgeing
         Try
             If lTermsID <= 0 Then
                 Dim sTable As String = If(iAccountType = 1, "[Debtor]", "[Creditor]")
-                Dim dtbTerms As DataTable = typConnection.dbcConnector.GetDataTable(" SELECT [TermsID] FROM " & sTable & " WHERE [ID] = " & lAccountID)
+                Dim dtbTerms As DataTable = typConnection.dbcConnector.GetDataTable(" SELECT [TermsID] FROM " & sTable & " WHERE [ID] = @AccountID", New Hashtable From {{"@AccountID", lAccountID}})
                 If dtbTerms IsNot Nothing AndAlso dtbTerms.Rows.Count > 0 AndAlso Not IsDBNull(dtbTerms.Rows(0)("TermsID")) Then lTermsID = CLng(dtbTerms.Rows(0)("TermsID"))
             End If
             If lTermsID > 0 Then

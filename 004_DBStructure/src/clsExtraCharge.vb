@@ -17,7 +17,7 @@ Public Class clsExtraCharge
         Try
             Dim lFuelLevyChargeID As Long = clsClientPreferences.GetClientPrefDefaultID("FUEL_LEVY_CHARGE", typConnection)
             If lFuelLevyChargeID <= 0 Then Return False
-            Dim dtsCharge As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [ApplyToMinimum] FROM [ExtraCharge] WHERE [ID] = " & lFuelLevyChargeID)
+            Dim dtsCharge As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [ApplyToMinimum] FROM [ExtraCharge] WHERE [ID] = @ID", "Table", New Hashtable From {{"@ID", lFuelLevyChargeID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsCharge)
                 Case TrueFalseErrorType._Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
@@ -40,16 +40,20 @@ Public Class clsExtraCharge
 
             Dim sSQL As String = " SELECT * FROM ( SELECT [CHRG].[ID], [CHRG].[Code], ISNULL([CHRG_ML].[Description], [CHRG].[Description]) AS [Description] " &
                                  " FROM [ExtraCharge] AS [CHRG] LEFT JOIN [ExtraCharge_ML] AS [CHRG_ML] ON [CHRG_ML].[ExtraChargeID] = [CHRG].[ID] " &
-                                 " AND [CHRG_ML].[LanguageID] = " & typConnection.chlHandler.Language.CurrentLanguageID & " ) AS [ExtraCharge] "
+                                 " AND [CHRG_ML].[LanguageID] = @LanguageID ) AS [ExtraCharge] "
+            Dim htParameters As New Hashtable From {{"@LanguageID", typConnection.chlHandler.Language.CurrentLanguageID}}
             Select Case eSearch
                 Case AdvancedTextBox.eSearchField.SearchedByCode
-                    sSQL &= " WHERE [Code] = " & typConnection.dbcConnector.Str2SQL(sCode)
+                    sSQL &= " WHERE [Code] = @Code"
+                    htParameters("@Code") = If(sCode, "")
                 Case AdvancedTextBox.eSearchField.SearchedByDescription
-                    sSQL &= " WHERE [Description] = " & typConnection.dbcConnector.Str2SQL(sDescription)
+                    sSQL &= " WHERE [Description] = @Description"
+                    htParameters("@Description") = If(sDescription, "")
                 Case Else
-                    sSQL &= " WHERE [ID] = " & lID
+                    sSQL &= " WHERE [ID] = @ID"
+                    htParameters("@ID") = lID
             End Select
-            Dim dsData As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+            Dim dsData As DataSet = typConnection.dbcConnector.GetDataSet(sSQL, "Table", htParameters)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dsData)
                 Case TrueFalseErrorType._Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)

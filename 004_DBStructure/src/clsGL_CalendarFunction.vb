@@ -35,10 +35,10 @@ Public Class clsGL_CalendarFunction
     Public Shared Function GetGLPeriodID(ByVal dtDate As Date, ByRef typCalendar As cls_FMS_GL_Calendar, ByVal bCheckOpen As Boolean, ByVal typConnection As IConnectionVars, Optional ByVal eStatusField As eGLPeriodStatusField = eGLPeriodStatusField.PeriodStatus) As Boolean
         Try
             Dim sSQL As String = " SELECT [ID], ISNULL([" & GetStatusColumn(eStatusField) & "],0) AS [LedgerStatusID] FROM [FMS_GL_Calendar] "
-            sSQL &= " WHERE [PeriodStartDate] <= " & typConnection.dbcConnector.Date2SQL(dtDate.Date)
-            sSQL &= " AND [PeriodEndDate] >= " & typConnection.dbcConnector.Date2SQL(dtDate.Date)
+            sSQL &= " WHERE [PeriodStartDate] <= @Date"
+            sSQL &= " AND [PeriodEndDate] >= @Date"
             sSQL &= " ORDER BY [PeriodStartDate] "
-            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@Date", If(dtDate.Year > 1900, CObj(dtDate.Date), DBNull.Value)}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

@@ -437,7 +437,7 @@ Partial Public Class clsInvoice
         Try
             Dim typPre As cls_FMS_PreInvoiceHeader = clsPreInvoiceHeader.GetFMS_PreInvoiceHeader(lPreInvoiceID, typConnection)
             If typPre Is Nothing OrElse typPre.CustID = 0 Then Return False
-            Dim dtsRun As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [InvoiceRunID] FROM [FMS_PreInvoiceHeader] WHERE [ID] = " & lPreInvoiceID)
+            Dim dtsRun As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [InvoiceRunID] FROM [FMS_PreInvoiceHeader] WHERE [ID] = @PreInvoiceID", "Table", New Hashtable From {{"@PreInvoiceID", lPreInvoiceID}})
             If _lStatusEnteredID = 0 Then _lStatusEnteredID = clsParamVar.GetID(typConnection, "INVOICE_STATUS", eInvoiceStatus.Entered)
 
             Dim typInvoice As New cls_FMS_InvoiceHeader
@@ -490,9 +490,9 @@ Partial Public Class clsInvoice
                 If Not bOK Then Exit For
                 Dim lNewLineID As Long = typConnection.dbcConnector.Identity()
                 sSQL = " INSERT INTO [FMS_InvoiceSublines] ([InvoiceLineID], [LineID], [TextField1], [TextField2], [TextField3], [TextField4], [TextField5], [NumField1], [NumField2], [NumField3], [NumField4], [NumField5], [NumField6], [NumField7], [DocumentLineID]) "
-                sSQL &= " SELECT " & lNewLineID & ", [LineID], [TextField1], [TextField2], [TextField3], [TextField4], [TextField5], [NumField1], [NumField2], [NumField3], [NumField4], [NumField5], [NumField6], [NumField7], [DocumentLineID] "
-                sSQL &= " FROM [FMS_PreInvoiceSublines] WHERE [PreInvoiceLineID] = " & typPreLine.ID
-                bOK = typConnection.dbcConnector.ExecTransaction(sSQL)
+                sSQL &= " SELECT @InvoiceLineID, [LineID], [TextField1], [TextField2], [TextField3], [TextField4], [TextField5], [NumField1], [NumField2], [NumField3], [NumField4], [NumField5], [NumField6], [NumField7], [DocumentLineID] "
+                sSQL &= " FROM [FMS_PreInvoiceSublines] WHERE [PreInvoiceLineID] = @PreInvoiceLineID"
+                bOK = typConnection.dbcConnector.ExecTransaction(sSQL, New Hashtable From {{"@InvoiceLineID", lNewLineID}, {"@PreInvoiceLineID", typPreLine.ID}})
                 If Not bOK Then Exit For
             Next
             If Not bOK Then typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
@@ -576,9 +576,9 @@ Partial Public Class clsInvoice
                                                 ByRef sDescription As String, ByRef lChargeTypeID As Long, ByVal typConnection As IConnectionVars) As Boolean
         Try
             Dim sSQL As String = " SELECT TOP 1 [Amount], [CalcType], [Description], [ChargeTypeID] FROM [DebtorInvoiceFee] "
-            sSQL &= " WHERE [DebtorID] = " & lDebtorID & " AND [FeeType] = " & iFeeType & " AND [EffectiveDate] <= " & typConnection.dbcConnector.Date2SQL(dteDate)
+            sSQL &= " WHERE [DebtorID] = @DebtorID AND [FeeType] = @FeeType AND [EffectiveDate] <= @Date"
             sSQL &= " ORDER BY [EffectiveDate] DESC "
-            Dim dtsFee As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+            Dim dtsFee As DataSet = typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@DebtorID", lDebtorID}, {"@FeeType", iFeeType}, {"@Date", If(dteDate.Year > 1900, CObj(dteDate), DBNull.Value)}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsFee)
                 Case TrueFalseErrorType.False
                     With dtsFee.Tables(0).Rows(0)

@@ -28,8 +28,8 @@ Public Class clsMFGJobVariance
             sSQL &= ", P.[Code] AS [_ProductCode], P.[LongDescription] AS [_ProductDesc], ISNULL(P.[SOH_UOMID],0) AS [_UOMID], ISNULL(P.[MakeItem],0) AS [_MakeItem], ISNULL(P.[NonInventoryItem],0) AS [_NonInventoryItem] "
             sSQL &= ", NP.[Code] AS [_NewProductCode], NP.[LongDescription] AS [_NewProductDesc], ISNULL(NP.[SOH_UOMID],0) AS [_NewUOMID], ISNULL(NP.[MakeItem],0) AS [_NewMakeItem], ISNULL(NP.[NonInventoryItem],0) AS [_NewNonInventoryItem] "
             sSQL &= " FROM [MFG_JobVariance] JV LEFT JOIN [Product] P ON P.[ID] = JV.[ProductID] LEFT JOIN [Product] NP ON NP.[ID] = JV.[NewProductID] "
-            sSQL &= " WHERE JV.[JobID] = " & typMFGJob.ID & " ORDER BY JV.[ID] "
-            Dim dtsDataset As DataSet = _typConnection.dbcConnector.GetDataSet(sSQL)
+            sSQL &= " WHERE JV.[JobID] = @JobID ORDER BY JV.[ID] "
+            Dim dtsDataset As DataSet = _typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@JobID", typMFGJob.ID}})
             Select Case _typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType.Error
                     _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, _typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

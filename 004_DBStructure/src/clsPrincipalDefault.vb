@@ -15,9 +15,9 @@ Public Class clsPrincipalDefault
         Dim typDefault As New cls_WMS_PrincipalDefault
         Try
             Dim sSQL As String = " SELECT [ID], [PrincipalID], [WarehouseID], [ProductGroupID], [StockOrderChargingUOM] FROM [WMS_PrincipalDefault] " &
-                                 " WHERE [PrincipalID] = " & lPrincipalID & " AND [WarehouseID] = " & lWarehouseID &
-                                 " AND [ProductGroupID] IN (0, " & lProductGroupID & ") ORDER BY [ProductGroupID] DESC "
-            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+                                 " WHERE [PrincipalID] = @PrincipalID AND [WarehouseID] = @WarehouseID" &
+                                 " AND [ProductGroupID] IN (0, @ProductGroupID) ORDER BY [ProductGroupID] DESC "
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@PrincipalID", lPrincipalID}, {"@WarehouseID", lWarehouseID}, {"@ProductGroupID", lProductGroupID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType._Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

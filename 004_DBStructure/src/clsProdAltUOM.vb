@@ -63,13 +63,14 @@ Public Class clsProdAltUOM
     ''' <summary>
     ''' The units that sCondition (with its own WHERE, on [ProdAltUOM]'s columns) selects, in
     ''' sOrderBy's order (by conversion quantity when ""). Empty when none or on an error.
+    ''' htParameters holds the values of the parameters sCondition and sOrderBy name.
     ''' </summary>
-    Public Shared Function GetProductUnitsOfMeasure(ByVal typConnection As IConnectionVars, ByVal sCondition As String, Optional ByVal sOrderBy As String = "") As List(Of cls_ProdAltUOM)
+    Public Shared Function GetProductUnitsOfMeasure(ByVal typConnection As IConnectionVars, ByVal sCondition As String, Optional ByVal sOrderBy As String = "", Optional ByVal htParameters As Hashtable = Nothing) As List(Of cls_ProdAltUOM)
         Dim lstUnits As New List(Of cls_ProdAltUOM)
         Try
             Dim sSQL As String = " SELECT * FROM ( " & SQL_SELECT & " ) AS [ProdAltUOM] " & sCondition
             sSQL &= " ORDER BY " & If(sOrderBy = "", "[ConversionQty], [ID]", sOrderBy)
-            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(sSQL, "Table", htParameters)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType._Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
@@ -85,15 +86,15 @@ Public Class clsProdAltUOM
     End Function
 
     ' The first unit sCondition selects, or a blank one (ID 0).
-    Private Shared Function GetFirst(ByVal typConnection As IConnectionVars, ByVal sCondition As String, Optional ByVal sOrderBy As String = "") As cls_ProdAltUOM
-        Dim lstUnits As List(Of cls_ProdAltUOM) = GetProductUnitsOfMeasure(typConnection, sCondition, sOrderBy)
+    Private Shared Function GetFirst(ByVal typConnection As IConnectionVars, ByVal sCondition As String, Optional ByVal sOrderBy As String = "", Optional ByVal htParameters As Hashtable = Nothing) As cls_ProdAltUOM
+        Dim lstUnits As List(Of cls_ProdAltUOM) = GetProductUnitsOfMeasure(typConnection, sCondition, sOrderBy, htParameters)
         If lstUnits.Count = 0 Then Return New cls_ProdAltUOM
         Return lstUnits(0)
     End Function
 
     ''' <summary>The unit with this [ProdAltUOM] ID (blank when there is none).</summary>
     Public Shared Function GetProdAltUOM(ByVal lProdAltUOMID As Long, ByVal typConnection As IConnectionVars) As cls_ProdAltUOM
-        Return GetFirst(typConnection, " WHERE [ID] = " & lProdAltUOMID)
+        Return GetFirst(typConnection, " WHERE [ID] = @ProdAltUOMID", "", New Hashtable From {{"@ProdAltUOMID", lProdAltUOMID}})
     End Function
 
     ''' <summary>
@@ -101,8 +102,9 @@ Public Class clsProdAltUOM
     ''' where the principal has one (blank when the product has no such unit).
     ''' </summary>
     Public Shared Function GetProdAltUOM(ByVal typConnection As IConnectionVars, ByVal lPrincipalID As Long, ByVal lProductID As Long, ByVal lUOMID As Long) As cls_ProdAltUOM
-        Return GetFirst(typConnection, " WHERE [ProductID] = " & lProductID & " AND [UOMID] = " & lUOMID,
-                        " CASE WHEN [PrincipalID] = " & lPrincipalID & " THEN 0 ELSE 1 END, [ID] ")
+        Return GetFirst(typConnection, " WHERE [ProductID] = @ProductID AND [UOMID] = @UOMID",
+                        " CASE WHEN [PrincipalID] = @PrincipalID THEN 0 ELSE 1 END, [ID] ",
+                        New Hashtable From {{"@ProductID", lProductID}, {"@UOMID", lUOMID}, {"@PrincipalID", lPrincipalID}})
     End Function
 
     ''' <summary>
@@ -130,7 +132,7 @@ Public Class clsProdAltUOM
     ''' 0); Nothing when it has none.
     ''' </summary>
     Public Shared Function Populate_ProdAltUOM_Cached(ByVal lPrincipalID As Long, ByVal lProductID As Long, ByVal typConnection As IConnectionVars) As cls_ProdAltUOM()
-        Dim lstUnits As List(Of cls_ProdAltUOM) = GetProductUnitsOfMeasure(typConnection, " WHERE [ProductID] = " & lProductID & " AND [PrincipalID] IN (-1, 0, " & lPrincipalID & ") ")
+        Dim lstUnits As List(Of cls_ProdAltUOM) = GetProductUnitsOfMeasure(typConnection, " WHERE [ProductID] = @ProductID AND [PrincipalID] IN (-1, 0, @PrincipalID) ", "", New Hashtable From {{"@ProductID", lProductID}, {"@PrincipalID", lPrincipalID}})
         If lstUnits.Count = 0 Then Return Nothing
         Return lstUnits.ToArray
     End Function

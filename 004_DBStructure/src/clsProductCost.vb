@@ -40,10 +40,11 @@ Public Class clsProductCost
                                           ByVal prmParameters As ManageParameters.IManageParameters) As cls_ProductCost
         Dim typCost As New cls_ProductCost
         Try
-            Dim sSQL As String = " SELECT TOP 1 * FROM [ProductCost] WHERE [ProductID] = " & lProductID &
-                                 " AND [EffectiveDate] < " & chlHandler.DatabaseObject.Date2SQL(dteDate.Date.AddDays(1)) &
+            Dim dteNextDay As Date = dteDate.Date.AddDays(1)
+            Dim sSQL As String = " SELECT TOP 1 * FROM [ProductCost] WHERE [ProductID] = @ProductID" &
+                                 " AND [EffectiveDate] < @NextDay" &
                                  " ORDER BY [EffectiveDate] DESC, [ID] DESC "
-            Dim dtsCost As DataSet = chlHandler.DatabaseObject.GetDataSet(sSQL)
+            Dim dtsCost As DataSet = chlHandler.DatabaseObject.GetDataSet(sSQL, "Table", New Hashtable From {{"@ProductID", lProductID}, {"@NextDay", If(dteNextDay.Year > 1900, CObj(dteNextDay), DBNull.Value)}})
             Select Case chlHandler.DatabaseObject.DatasetIsEmpty(dtsCost)
                 Case TrueFalseErrorType.Error
                     chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, chlHandler.DatabaseObject.GetErrorException, MsgBoxStyle.Critical)

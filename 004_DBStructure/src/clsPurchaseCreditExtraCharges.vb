@@ -15,9 +15,9 @@ Public Class clsPurchaseCreditExtraCharges
     Public Shared Function GetPurchaseCreditExtraCharges(ByVal lPurchaseCreditID As Long, ByVal typConnection As IConnectionVars) As DataSet
         Dim dtsCharges As DataSet = Nothing
         Try
-            Dim sSQL As String = clsPurchaseOrderExtraCharges.GetSQL_PurchaseOrderExtraCharges(typConnection, " WHERE [PurchaseCreditExtraCharges].[PurchaseCreditID] = " & lPurchaseCreditID)
+            Dim sSQL As String = clsPurchaseOrderExtraCharges.GetSQL_PurchaseOrderExtraCharges(typConnection, " WHERE [PurchaseCreditExtraCharges].[PurchaseCreditID] = @PurchaseCreditID")
             sSQL = sSQL.Replace("PurchaseOrderExtraCharges", "PurchaseCreditExtraCharges").Replace("[PurchaseOrderID]", "[PurchaseCreditID]")
-            dtsCharges = typConnection.dbcConnector.GetDataSet(sSQL)
+            dtsCharges = typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@PurchaseCreditID", lPurchaseCreditID}})
             If typConnection.dbcConnector.DatasetIsEmpty(dtsCharges) = TrueFalseErrorType._Error Then
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
             End If

@@ -592,16 +592,20 @@ Partial Public Class clsPurchaseOrder
             Dim strSQLStatement As String = " SELECT "
             If eSearch <> AdvancedTextBox.eSearchField.ID Then strSQLStatement += " TOP 2 "
             strSQLStatement += " [PurchaseOrder].[ID], [PurchaseOrder].[OrderNo] AS [Code], [PurchaseOrder].[Reference] AS [Description] FROM [PurchaseOrder] "
+            Dim htParameters As New Hashtable
             If eSearch = AdvancedTextBox.eSearchField.ID Then
-                strSQLStatement += " WHERE [PurchaseOrder].[ID] = " & lID
+                strSQLStatement += " WHERE [PurchaseOrder].[ID] = @ID"
+                htParameters("@ID") = lID
             ElseIf eSearch = AdvancedTextBox.eSearchField.Code Then
-                strSQLStatement += " WHERE [PurchaseOrder].[OrderNo] = " & chlHandler.DatabaseObject.Str2SQL(sCode)
+                strSQLStatement += " WHERE [PurchaseOrder].[OrderNo] = @OrderNo"
+                htParameters("@OrderNo") = If(sCode, "")
             ElseIf eSearch = AdvancedTextBox.eSearchField.Description Then
-                strSQLStatement += " WHERE [PurchaseOrder].[Reference] = " & chlHandler.DatabaseObject.Str2SQL(sDescription)
+                strSQLStatement += " WHERE [PurchaseOrder].[Reference] = @Reference"
+                htParameters("@Reference") = If(sDescription, "")
             Else
                 Return False
             End If
-            Dim dtsDetails As DataSet = chlHandler.DatabaseObject.GetDataSet(strSQLStatement)
+            Dim dtsDetails As DataSet = chlHandler.DatabaseObject.GetDataSet(strSQLStatement, "Table", htParameters)
             Select Case chlHandler.DatabaseObject.DatasetIsEmpty(dtsDetails)
                 Case TrueFalseErrorType.ErrorOccurred
                     chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, chlHandler.DatabaseObject.GetErrorException, MsgBoxStyle.Critical)

@@ -23,10 +23,10 @@ Public Class clsPurchaseRequestLine
                                  " LEFT JOIN [Product] ON [Product].[ID] = [PurchaseRequestLine].[ProductID] " &
                                  " LEFT JOIN [ProdAltUOM] AS [ProductUOM] ON [ProductUOM].[ID] = [PurchaseRequestLine].[ProductUOMID] " &
                                  " LEFT JOIN [Param] AS [P_UOM] ON [P_UOM].[ID] = [ProductUOM].[UOMID] " &
-                                 " WHERE [PurchaseRequestLine].[PurchaseRequestID] = " & lPurchaseRequestID
+                                 " WHERE [PurchaseRequestLine].[PurchaseRequestID] = @PurchaseRequestID"
             If Not bSundryType Then sSQL &= " AND [PurchaseRequestLine].[ProductID] > 0 "
             sSQL &= " ORDER BY [PurchaseRequestLine].[LineNumber], [PurchaseRequestLine].[ID] "
-            Dim dtsLines As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+            Dim dtsLines As DataSet = typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@PurchaseRequestID", lPurchaseRequestID}})
             If typConnection.dbcConnector.DatasetIsEmpty(dtsLines) = TrueFalseErrorType._Error Then
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 Return Nothing

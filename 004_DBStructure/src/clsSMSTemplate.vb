@@ -35,9 +35,9 @@ Public Class clsSMSTemplate
         Return typSMSTemplate
     End Function
 
-    ''' <summary>The first template that sCondition (a WHERE clause) finds.</summary>
-    Public Shared Function GetSMSTemplate(ByVal sCondition As String, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars) As cls_SMSTemplate
-        Dim dtsData As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_SMSTemplate(typConnection, sCondition))
+    ''' <summary>The first template that sCondition (a WHERE clause, its values in htParameters) finds.</summary>
+    Public Shared Function GetSMSTemplate(ByVal sCondition As String, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars, Optional ByVal htParameters As Hashtable = Nothing) As cls_SMSTemplate
+        Dim dtsData As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_SMSTemplate(typConnection, sCondition), "Table", htParameters)
         Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsData)
             Case TrueFalseErrorType._Error
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
@@ -48,7 +48,7 @@ Public Class clsSMSTemplate
     End Function
 
     Public Shared Function GetSMSTemplate(ByVal lSMSTemplateID As Long, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars) As cls_SMSTemplate
-        Return GetSMSTemplate(" WHERE [ID] = " & lSMSTemplateID, typConnection)
+        Return GetSMSTemplate(" WHERE [ID] = @SMSTemplateID", typConnection, New Hashtable From {{"@SMSTemplateID", lSMSTemplateID}})
     End Function
 
 End Class

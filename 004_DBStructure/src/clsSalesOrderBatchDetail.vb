@@ -23,10 +23,10 @@ Public Class clsSalesOrderBatchDetail
             sSQL &= " FROM [SalesOrderBatchDetail] "
             sSQL &= " LEFT JOIN [WMS_ProdWHBatchBin] ON [WMS_ProdWHBatchBin].[ID] = [SalesOrderBatchDetail].[ProdWHBatchBinID] "
             sSQL &= " LEFT JOIN [Param] AS [GradeParam] ON [GradeParam].[ID] = [SalesOrderBatchDetail].[GradeID] "
-            sSQL &= " WHERE [SalesOrderBatchDetail].[SalesOrderID] = " & typSalesOrder.ID
+            sSQL &= " WHERE [SalesOrderBatchDetail].[SalesOrderID] = @SalesOrderID"
             If bPickedOnly Then sSQL &= " AND [SalesOrderBatchDetail].[PickedFlag] = " & CInt(YesNoType.Yes)
             sSQL &= " ORDER BY [SalesOrderBatchDetail].[SalesOrderLineID], [SalesOrderBatchDetail].[ID] "
-            Return typConnection.dbcConnector.GetDataSet(sSQL)
+            Return typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@SalesOrderID", typSalesOrder.ID}})
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try

@@ -45,7 +45,7 @@ Public Class clsStockMovementLine
     ''' <summary>The movement's lines as a dataset (the columns of GetSQL_StockMovementLine), in ID order.</summary>
     Public Shared Function GetStockMovementLines(ByVal typStockMovement As cls_StockMovement, ByVal typConnection As IConnectionVars) As DataSet
         Try
-            Return typConnection.dbcConnector.GetDataSet(GetSQL_StockMovementLine(typConnection, " WHERE [StockMovementID] = " & typStockMovement.ID & " ORDER BY [ID] "))
+            Return typConnection.dbcConnector.GetDataSet(GetSQL_StockMovementLine(typConnection, " WHERE [StockMovementID] = @StockMovementID ORDER BY [ID] "), "Table", New Hashtable From {{"@StockMovementID", typStockMovement.ID}})
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
@@ -104,12 +104,12 @@ Public Class clsStockMovementLine
         Return typDetail
     End Function
 
-    ''' <summary>The batch lines of a line (lStockMovementLineID &gt; 0) or of a whole movement.</summary>
-    Private Shared Function GetBatchDetails(ByVal sCondition As String, ByVal typConnection As IConnectionVars) As List(Of cls_StockMovementBatchDetail)
+    ''' <summary>The batch lines of a line (lStockMovementLineID &gt; 0) or of a whole movement; htParameters holds sCondition's values.</summary>
+    Private Shared Function GetBatchDetails(ByVal sCondition As String, ByVal typConnection As IConnectionVars, ByVal htParameters As Hashtable) As List(Of cls_StockMovementBatchDetail)
         Dim lstDetails As New List(Of cls_StockMovementBatchDetail)
         Dim dtsDetails As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [StockMovementBatchDetail].*, [WMS_ProdWHBatchBin].[BinLocationID] AS [FromBinLocationID] FROM [StockMovementBatchDetail] " &
                                                                           " LEFT JOIN [WMS_ProdWHBatchBin] ON [WMS_ProdWHBatchBin].[ID] = [StockMovementBatchDetail].[FromProdWHBatchBinID] " &
-                                                                          sCondition & " ORDER BY [StockMovementBatchDetail].[ID] ")
+                                                                          sCondition & " ORDER BY [StockMovementBatchDetail].[ID] ", "Table", htParameters)
         Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDetails)
             Case TrueFalseErrorType.Error
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
@@ -127,13 +127,14 @@ Public Class clsStockMovementLine
     Public Shared Function GetStockMovementLine(ByVal lStockMovementLineID As Long, ByVal typConnection As IConnectionVars) As cls_StockMovementLine
         Dim typLine As New cls_StockMovementLine With {.BatchDetailLines = New List(Of cls_StockMovementBatchDetail)}
         Try
-            Dim dtsLine As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_StockMovementLine(typConnection, " WHERE [ID] = " & lStockMovementLineID))
+            Dim htParameters As New Hashtable From {{"@StockMovementLineID", lStockMovementLineID}}
+            Dim dtsLine As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_StockMovementLine(typConnection, " WHERE [ID] = @StockMovementLineID"), "Table", htParameters)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsLine)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 Case TrueFalseErrorType.False
                     typLine = Populate_StockMovementLine(dtsLine.Tables(0).Rows(0), typConnection)
-                    typLine.BatchDetailLines = GetBatchDetails(" WHERE [StockMovementBatchDetail].[StockMovementLineID] = " & lStockMovementLineID, typConnection)
+                    typLine.BatchDetailLines = GetBatchDetails(" WHERE [StockMovementBatchDetail].[StockMovementLineID] = @StockMovementLineID", typConnection, htParameters)
             End Select
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
@@ -145,12 +146,13 @@ Public Class clsStockMovementLine
     Public Shared Function GetStockMovementLineList(ByVal lStockMovementID As Long, ByVal typConnection As IConnectionVars) As List(Of cls_StockMovementLine)
         Dim lstLines As New List(Of cls_StockMovementLine)
         Try
-            Dim dtsLines As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_StockMovementLine(typConnection, " WHERE [StockMovementID] = " & lStockMovementID & " ORDER BY [ID] "))
+            Dim htParameters As New Hashtable From {{"@StockMovementID", lStockMovementID}}
+            Dim dtsLines As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_StockMovementLine(typConnection, " WHERE [StockMovementID] = @StockMovementID ORDER BY [ID] "), "Table", htParameters)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsLines)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 Case TrueFalseErrorType.False
-                    Dim lstDetails As List(Of cls_StockMovementBatchDetail) = GetBatchDetails(" WHERE [StockMovementBatchDetail].[StockMovementID] = " & lStockMovementID, typConnection)
+                    Dim lstDetails As List(Of cls_StockMovementBatchDetail) = GetBatchDetails(" WHERE [StockMovementBatchDetail].[StockMovementID] = @StockMovementID", typConnection, htParameters)
                     For Each rowLine As DataRow In dtsLines.Tables(0).Rows
                         Dim typLine As cls_StockMovementLine = Populate_StockMovementLine(rowLine, typConnection)
                         typLine.BatchDetailLines = lstDetails.FindAll(Function(typDetail) typDetail.StockMovementLineID = typLine.ID)
