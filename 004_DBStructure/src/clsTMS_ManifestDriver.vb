@@ -19,7 +19,7 @@ Public Class clsTMS_ManifestDriver
     Public Shared Function GetManifestDrivers(ByVal lManifestID As Long, ByVal typConnection As IConnectionVars) As List(Of cls_TMS_ManifestDriver)
         Dim lstDrivers As New List(Of cls_TMS_ManifestDriver)
         Try
-            Dim dtsDrivers As DataSet = typConnection.dbcConnector.GetDataSet("SELECT * FROM [TMS_ManifestDriver] WHERE [ManifestID] = " & lManifestID & " ORDER BY [ID]")
+            Dim dtsDrivers As DataSet = typConnection.dbcConnector.GetDataSet("SELECT * FROM [TMS_ManifestDriver] WHERE [ManifestID] = @ManifestID ORDER BY [ID]", "Table", New Hashtable From {{"@ManifestID", lManifestID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDrivers)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

@@ -488,13 +488,12 @@ Partial Public Class clsTransportPricingCommon
     Private Shared Function GetRangeParamID(ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars, ByVal sParam As String, ByVal dblTotal As Double,
                                             ByVal lDebtorID As Long, ByVal lChargeTypeID As Long) As Long
         Try
-            Dim sTotal As String = dblTotal.ToString(Globalization.CultureInfo.InvariantCulture)
-            Dim sSQL As String = "SELECT TOP 1 [ID] FROM [Param] WHERE [Param] = " & typConnection.dbcConnector.Str2SQL(sParam) & " AND [Active] = 1" &
-                                 " AND ISNULL([NumField1], 0) <= " & sTotal & " AND (ISNULL([NumField2], 0) = 0 OR [NumField2] >= " & sTotal & ")" &
-                                 " AND ISNULL([NumField3], 0) IN (0, " & lDebtorID & ")"
-            If lChargeTypeID >= 0 Then sSQL &= " AND ISNULL([NumField4], 0) IN (0, " & lChargeTypeID & ")"
+            Dim sSQL As String = "SELECT TOP 1 [ID] FROM [Param] WHERE [Param] = @Param AND [Active] = 1" &
+                                 " AND ISNULL([NumField1], 0) <= @Total AND (ISNULL([NumField2], 0) = 0 OR [NumField2] >= @Total)" &
+                                 " AND ISNULL([NumField3], 0) IN (0, @DebtorID)"
+            If lChargeTypeID >= 0 Then sSQL &= " AND ISNULL([NumField4], 0) IN (0, @ChargeTypeID)"
             sSQL &= " ORDER BY ISNULL([NumField3], 0) DESC" & If(lChargeTypeID >= 0, ", ISNULL([NumField4], 0) DESC", "") & ", [NumField1] DESC"
-            Dim dtsRange As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+            Dim dtsRange As DataSet = typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@Param", If(sParam, "")}, {"@Total", dblTotal}, {"@DebtorID", lDebtorID}, {"@ChargeTypeID", lChargeTypeID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsRange)
                 Case TrueFalseErrorType.False
                     Return CLng(dtsRange.Tables(0).Rows(0)("ID"))

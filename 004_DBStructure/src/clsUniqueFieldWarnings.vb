@@ -53,9 +53,9 @@ Public Class clsUniqueFieldWarnings
             Dim sTable As String = "", sColumn As String = "", sCustomerColumn As String = ""
             GetFieldColumns(eField, sTable, sColumn, sCustomerColumn)
             If sTable = "" Then Return eUniqueFieldWarningReturnType.FieldIsValid
-            Dim sSQL As String = "SELECT COUNT(*) AS [Duplicates] FROM [" & sTable & "] WHERE [" & sColumn & "] = " & typConnection.dbcConnector.Str2SQL(sValue) &
-                                 " AND [" & sCustomerColumn & "] = " & lCustomerID & " AND [ID] <> " & lDatabaseRecordID
-            Dim dtsData As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+            Dim sSQL As String = "SELECT COUNT(*) AS [Duplicates] FROM [" & sTable & "] WHERE [" & sColumn & "] = @Value" &
+                                 " AND [" & sCustomerColumn & "] = @CustomerID AND [ID] <> @RecordID"
+            Dim dtsData As DataSet = typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@Value", sValue}, {"@CustomerID", lCustomerID}, {"@RecordID", lDatabaseRecordID}})
             If typConnection.dbcConnector.DatasetIsEmpty(dtsData) = TrueFalseErrorType._Error Then
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 Return eUniqueFieldWarningReturnType.FieldIsValid

@@ -16,9 +16,9 @@ Public Class clsVALLATRO_BatchCardStaffEmployee
         Dim lstStaff As New List(Of cls_VALLATRO_BatchCardStaffEmployee)
         Try
             Dim sSQL As String = " SELECT [EmployeeID], [StartDateTime], [EndDateTime] FROM [VALLATRO_BatchCardStaffEmployee] "
-            sSQL &= " WHERE [WorkCentreID] = " & lWorkCentreID & " AND [ShiftID] = " & lShiftID
-            sSQL &= " AND DATEDIFF(d, [ShiftStartDate], " & typConnection.dbcConnector.Date2SQL(dtShiftStart) & ") = 0 ORDER BY [EmployeeID], [StartDateTime] "
-            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+            sSQL &= " WHERE [WorkCentreID] = @WorkCentreID AND [ShiftID] = @ShiftID"
+            sSQL &= " AND DATEDIFF(d, [ShiftStartDate], @ShiftStart) = 0 ORDER BY [EmployeeID], [StartDateTime] "
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@WorkCentreID", lWorkCentreID}, {"@ShiftID", lShiftID}, {"@ShiftStart", If(dtShiftStart.Year > 1900, CObj(dtShiftStart), DBNull.Value)}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

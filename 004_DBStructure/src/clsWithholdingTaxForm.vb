@@ -16,7 +16,7 @@ Public Class clsWithholdingTaxForm
     Public Shared Function GetFMS_WithholdingTaxForm(ByVal eRefType As eWTReferenceType, ByVal lRefID As Long, ByVal typConnection As IConnectionVars) As cls_FMS_WithholdingTaxForm
         Dim typForm As New cls_FMS_WithholdingTaxForm
         Try
-            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT * FROM [FMS_WithholdingTaxForm] WHERE [RefType] = " & CInt(eRefType) & " AND [RefID] = " & lRefID)
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT * FROM [FMS_WithholdingTaxForm] WHERE [RefType] = @RefType AND [RefID] = @RefID", "Table", New Hashtable From {{"@RefType", CInt(eRefType)}, {"@RefID", lRefID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
