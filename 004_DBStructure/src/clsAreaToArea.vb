@@ -13,11 +13,11 @@ Public Class clsAreaToArea
         Try
             Dim sSQL As String = "SELECT A.* FROM [AreaToArea] AS A " &
                                  " WHERE A.[Active] = 1 " &
-                                 " AND ((A.[SenderAreaID] = " & lSenderAreaID & " AND A.[ReceiverAreaID] = " & lReceiverAreaID & ")" &
-                                 "   OR (A.[ReciprocalFlag] = 1 AND A.[SenderAreaID] = " & lReceiverAreaID & " AND A.[ReceiverAreaID] = " & lSenderAreaID & "))" &
-                                 " AND EXISTS (SELECT 1 FROM [AreaToAreaCustomer] AS C WHERE C.[AreaToAreaID] = A.[ID] AND C.[DebtorID] = " & lDebtorID & ")" &
-                                 " ORDER BY CASE WHEN A.[SenderAreaID] = " & lSenderAreaID & " THEN 0 ELSE 1 END, A.[ID]"
-            Dim dtsLinks As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+                                 " AND ((A.[SenderAreaID] = @SenderAreaID AND A.[ReceiverAreaID] = @ReceiverAreaID)" &
+                                 "   OR (A.[ReciprocalFlag] = 1 AND A.[SenderAreaID] = @ReceiverAreaID AND A.[ReceiverAreaID] = @SenderAreaID))" &
+                                 " AND EXISTS (SELECT 1 FROM [AreaToAreaCustomer] AS C WHERE C.[AreaToAreaID] = A.[ID] AND C.[DebtorID] = @DebtorID)" &
+                                 " ORDER BY CASE WHEN A.[SenderAreaID] = @SenderAreaID THEN 0 ELSE 1 END, A.[ID]"
+            Dim dtsLinks As DataSet = typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@SenderAreaID", lSenderAreaID}, {"@ReceiverAreaID", lReceiverAreaID}, {"@DebtorID", lDebtorID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsLinks)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

@@ -15,7 +15,7 @@ Public Class clsBankAccount
     Public Shared Function GetFMS_BankAccount(ByVal lBankAccountID As Long, ByVal typConnection As IConnectionVars) As cls_FMS_BankAccount
         Dim typBankAccount As New cls_FMS_BankAccount
         Try
-            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [BankID], [AccountName], [AccountNo], [BSBNo] FROM [FMS_BankAccount] WHERE [ID] = " & lBankAccountID)
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [BankID], [AccountName], [AccountNo], [BSBNo] FROM [FMS_BankAccount] WHERE [ID] = @ID", "Table", New Hashtable From {{"@ID", lBankAccountID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

@@ -620,16 +620,20 @@ Partial Public Class clsBatchCard
             Dim strSQLStatement As String = " SELECT "
             If eSearch <> AdvancedTextBox.eSearchField.ID Then strSQLStatement += " TOP 2 "
             strSQLStatement += " [VALLATRO_BatchCard].[ID], [VALLATRO_BatchCard].[BatchNumber] AS [Code], [VALLATRO_BatchCard].[BatchNumber] AS [Description] FROM [VALLATRO_BatchCard] "
+            Dim htParameters As New Hashtable
             If eSearch = AdvancedTextBox.eSearchField.ID Then
-                strSQLStatement += " WHERE [VALLATRO_BatchCard].[ID] = " & lID
+                strSQLStatement += " WHERE [VALLATRO_BatchCard].[ID] = @ID"
+                htParameters.Add("@ID", lID)
             ElseIf eSearch = AdvancedTextBox.eSearchField.Code Then
-                strSQLStatement += " WHERE [VALLATRO_BatchCard].[BatchNumber] = " & chlHandler.DatabaseObject.Str2SQL(sCode)
+                strSQLStatement += " WHERE [VALLATRO_BatchCard].[BatchNumber] = @Code"
+                htParameters.Add("@Code", sCode)
             ElseIf eSearch = AdvancedTextBox.eSearchField.Description Then
-                strSQLStatement += " WHERE [VALLATRO_BatchCard].[BatchNumber] = " & chlHandler.DatabaseObject.Str2SQL(sDescription)
+                strSQLStatement += " WHERE [VALLATRO_BatchCard].[BatchNumber] = @Description"
+                htParameters.Add("@Description", sDescription)
             Else
                 Return False
             End If
-            Dim dtsDetails As DataSet = chlHandler.DatabaseObject.GetDataSet(strSQLStatement)
+            Dim dtsDetails As DataSet = chlHandler.DatabaseObject.GetDataSet(strSQLStatement, "Table", htParameters)
             Select Case chlHandler.DatabaseObject.DatasetIsEmpty(dtsDetails)
                 Case TrueFalseErrorType.ErrorOccurred
                     chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, chlHandler.DatabaseObject.GetErrorException, MsgBoxStyle.Critical)

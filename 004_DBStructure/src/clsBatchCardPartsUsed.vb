@@ -17,7 +17,7 @@ Public Class clsBatchCardPartsUsed
     Public Shared Function GetVALLATRO_BatchCardPartsUsed(ByVal lBatchCardID As Long, ByVal typConnection As IConnectionVars) As DataSet
         Dim dtsPartsUsed As DataSet = Nothing
         Try
-            dtsPartsUsed = typConnection.dbcConnector.GetDataSet(" SELECT * FROM [VALLATRO_BatchCardPartsUsed] WHERE [BatchCardID] = " & lBatchCardID & " ORDER BY [ID] ")
+            dtsPartsUsed = typConnection.dbcConnector.GetDataSet(" SELECT * FROM [VALLATRO_BatchCardPartsUsed] WHERE [BatchCardID] = @BatchCardID ORDER BY [ID] ", "Table", New Hashtable From {{"@BatchCardID", lBatchCardID}})
             If typConnection.dbcConnector.DatasetIsEmpty(dtsPartsUsed) = TrueFalseErrorType.Error Then
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
             End If
@@ -70,7 +70,10 @@ Public Class clsBatchCardPartsUsed
     ''' </summary>
     Public Shared Function PopulateBatchCardPartID(ByVal typPart As cls_VALLATRO_BatchCardPartsUsed, ByVal typConnection As IConnectionVars) As Boolean
         Try
-            Dim dtsPart As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_Declare(typPart, typConnection) & " SELECT [ID] FROM [VALLATRO_BatchCardPartsUsed] " & WHERE_SAME_PART)
+            Dim htParameters As New Hashtable From {{"@BatchCardID", typPart.BatchCardID}, {"@ProductID", typPart.ProductID}, {"@SerialBatch", typPart.SerialBatch}, {"@GradeID", typPart.GradeID},
+                                                    {"@UseByDate", If(typPart.UseByDate.Year > 1900, CObj(typPart.UseByDate), DBNull.Value)}, {"@MfgDate", If(typPart.MfgDate.Year > 1900, CObj(typPart.MfgDate), DBNull.Value)},
+                                                    {"@MixName", typPart.MixName}, {"@IssueNo", typPart.IssueNo}}
+            Dim dtsPart As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [ID] FROM [VALLATRO_BatchCardPartsUsed] " & WHERE_SAME_PART, "Table", htParameters)
             If typConnection.dbcConnector.DatasetIsEmpty(dtsPart) = TrueFalseErrorType.False Then
                 typPart.ID = CLng(dtsPart.Tables(0).Rows(0)("ID"))
                 Return True

@@ -35,7 +35,7 @@ Public Class clsCashReceiptsLines
     Public Shared Function GetFMS_CashReceiptsLines(ByVal lCashReceiptsHeaderID As Long, ByVal typConnection As IConnectionVars) As cls_FMS_CashReceiptsLines()
         Dim lstLines As New List(Of cls_FMS_CashReceiptsLines)
         Try
-            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT * FROM [FMS_CashReceiptsLines] WHERE [CashReceiptsHeaderID] = " & lCashReceiptsHeaderID & " ORDER BY [ID] ")
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT * FROM [FMS_CashReceiptsLines] WHERE [CashReceiptsHeaderID] = @CashReceiptsHeaderID ORDER BY [ID] ", "Table", New Hashtable From {{"@CashReceiptsHeaderID", lCashReceiptsHeaderID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

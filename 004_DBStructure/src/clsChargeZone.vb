@@ -17,7 +17,7 @@ Public Class clsChargeZone
     ''' The zone with this ID; a new zone (ID 0) when none.
     ''' </summary>
     Public Shared Function GetChargeZone(ByVal lChargeZoneID As Long, ByVal typConnection As IConnectionVars) As cls_ChargeZone
-        Return GetFirstChargeZone(" WHERE CZ.[ID] = " & lChargeZoneID, typConnection)
+        Return GetFirstChargeZone(" WHERE CZ.[ID] = @ChargeZoneID", typConnection, New Hashtable From {{"@ChargeZoneID", lChargeZoneID}})
     End Function
 
     ''' <summary>
@@ -25,8 +25,8 @@ Public Class clsChargeZone
     ''' debtor's own.
     ''' </summary>
     Public Shared Function GetChargeZoneByDepot(ByVal lFromDepotID As Long, ByVal lToDepotID As Long, ByVal typConnection As IConnectionVars) As cls_ChargeZone
-        Return GetFirstChargeZone(" WHERE CZ.[Active] = 1 AND CZ.[FromDepotID] = " & lFromDepotID & " AND CZ.[ToDepotID] = " & lToDepotID &
-                                  " ORDER BY CZ.[DebtorID], CZ.[ID] ", typConnection)
+        Return GetFirstChargeZone(" WHERE CZ.[Active] = 1 AND CZ.[FromDepotID] = @FromDepotID AND CZ.[ToDepotID] = @ToDepotID" &
+                                  " ORDER BY CZ.[DebtorID], CZ.[ID] ", typConnection, New Hashtable From {{"@FromDepotID", lFromDepotID}, {"@ToDepotID", lToDepotID}})
     End Function
 
     ''' <summary>
@@ -36,20 +36,20 @@ Public Class clsChargeZone
     ''' </summary>
     Public Shared Function GetChargeZoneByArea(ByVal lFromAreaID As Long, ByVal lToAreaID As Long, ByVal typConnection As IConnectionVars,
                                                Optional ByVal lDebtorID As Long = 0) As cls_ChargeZone
-        Dim sWhere As String = " LEFT JOIN [PickupDeliveryArea] AS FromArea ON FromArea.[ID] = " & lFromAreaID &
-                               " LEFT JOIN [PickupDeliveryArea] AS ToArea ON ToArea.[ID] = " & lToAreaID &
-                               " WHERE CZ.[Active] = 1 AND CZ.[DebtorID] IN (0, " & lDebtorID & ") " &
-                               " AND ((CZ.[FromAreaID] = " & lFromAreaID & " AND CZ.[ToAreaID] = " & lToAreaID & ") " &
+        Dim sWhere As String = " LEFT JOIN [PickupDeliveryArea] AS FromArea ON FromArea.[ID] = @FromAreaID" &
+                               " LEFT JOIN [PickupDeliveryArea] AS ToArea ON ToArea.[ID] = @ToAreaID" &
+                               " WHERE CZ.[Active] = 1 AND CZ.[DebtorID] IN (0, @DebtorID) " &
+                               " AND ((CZ.[FromAreaID] = @FromAreaID AND CZ.[ToAreaID] = @ToAreaID) " &
                                "   OR (CZ.[FromAreaID] = 0 AND CZ.[ToAreaID] = 0 AND CZ.[FromDeliveryZoneID] <> 0 " &
                                "       AND CZ.[FromDeliveryZoneID] = FromArea.[DeliveryZoneID] AND CZ.[ToDeliveryZoneID] = ToArea.[DeliveryZoneID])) " &
                                " ORDER BY CZ.[DebtorID] DESC, CZ.[FromAreaID] DESC, CZ.[ID] "
-        Return GetFirstChargeZone(sWhere, typConnection)
+        Return GetFirstChargeZone(sWhere, typConnection, New Hashtable From {{"@FromAreaID", lFromAreaID}, {"@ToAreaID", lToAreaID}, {"@DebtorID", lDebtorID}})
     End Function
 
-    Private Shared Function GetFirstChargeZone(ByVal sCondition As String, ByVal typConnection As IConnectionVars) As cls_ChargeZone
+    Private Shared Function GetFirstChargeZone(ByVal sCondition As String, ByVal typConnection As IConnectionVars, Optional ByVal htParameters As Hashtable = Nothing) As cls_ChargeZone
         Dim typChargeZone As New cls_ChargeZone
         Try
-            Dim dtsZones As DataSet = typConnection.dbcConnector.GetDataSet("SELECT CZ.* FROM [ChargeZone] AS CZ " & sCondition)
+            Dim dtsZones As DataSet = typConnection.dbcConnector.GetDataSet("SELECT CZ.* FROM [ChargeZone] AS CZ " & sCondition, "Table", htParameters)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsZones)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

@@ -53,10 +53,12 @@ Public Class clsCreditorTransaction
     ''' </summary>
     Public Shared Function GetCreditorTransaction(ByVal lDocTypeID As Long, ByVal lDocRefID As Long, ByVal dteDate As Date, ByVal typConnection As IConnectionVars) As cls_CreditorTransaction
         Dim sSQL As String = "SELECT TOP 1 * FROM [FMS_CreditorTransaction] "
-        sSQL &= " WHERE [DocumentTypeID] = " & lDocTypeID & " AND [DocumentReferenceID] = " & lDocRefID
-        sSQL &= " AND [RecordDate] <= " & typConnection.dbcConnector.Date2SQL(New Date(dteDate.Year, dteDate.Month, dteDate.Day, 23, 59, 59))
+        Dim dteEndOfDay As New Date(dteDate.Year, dteDate.Month, dteDate.Day, 23, 59, 59)
+        sSQL &= " WHERE [DocumentTypeID] = @DocTypeID AND [DocumentReferenceID] = @DocRefID"
+        sSQL &= " AND [RecordDate] <= @RecordDate"
         sSQL &= " ORDER BY [RecordDate] DESC, [ID] DESC"
-        Return Populate_CreditorTransaction(typConnection.dbcConnector.GetDataSet(sSQL), typConnection)
+        Dim htParameters As New Hashtable From {{"@DocTypeID", lDocTypeID}, {"@DocRefID", lDocRefID}, {"@RecordDate", If(dteEndOfDay.Year > 1900, CObj(dteEndOfDay), DBNull.Value)}}
+        Return Populate_CreditorTransaction(typConnection.dbcConnector.GetDataSet(sSQL, "Table", htParameters), typConnection)
     End Function
 
     ''' <summary>

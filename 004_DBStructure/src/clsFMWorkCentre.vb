@@ -43,10 +43,10 @@ Public Class clsFMWorkCentre
     ''' The formula work centres that sCondition selects, the default first; with bLoadWorkCentre
     ''' each with its work centre (and its preferred shifts).
     ''' </summary>
-    Public Shared Function GetVALLATRO_FMWorkCentres(ByVal sCondition As String, ByVal typConnection As IConnectionVars, ByVal bLoadWorkCentre As Boolean) As List(Of cls_VALLATRO_FMWorkCentre)
+    Public Shared Function GetVALLATRO_FMWorkCentres(ByVal sCondition As String, ByVal typConnection As IConnectionVars, ByVal bLoadWorkCentre As Boolean, Optional ByVal htParameters As Hashtable = Nothing) As List(Of cls_VALLATRO_FMWorkCentre)
         Dim lstResult As New List(Of cls_VALLATRO_FMWorkCentre)
         Try
-            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_VALLATRO_FMWorkCentre(sCondition) & " ORDER BY [IsDefault] DESC, [ID] ")
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_VALLATRO_FMWorkCentre(sCondition) & " ORDER BY [IsDefault] DESC, [ID] ", "Table", htParameters)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
@@ -67,7 +67,7 @@ Public Class clsFMWorkCentre
     ''' The formula work centre with that ID, or an empty one.
     ''' </summary>
     Public Shared Function GetVALLATRO_FMWorkCentre(ByVal lFMWorkCentreID As Long, ByVal typConnection As IConnectionVars, ByVal bLoadWorkCentre As Boolean) As cls_VALLATRO_FMWorkCentre
-        Dim lstResult As List(Of cls_VALLATRO_FMWorkCentre) = GetVALLATRO_FMWorkCentres(" WHERE [ID] = " & lFMWorkCentreID, typConnection, bLoadWorkCentre)
+        Dim lstResult As List(Of cls_VALLATRO_FMWorkCentre) = GetVALLATRO_FMWorkCentres(" WHERE [ID] = @ID", typConnection, bLoadWorkCentre, New Hashtable From {{"@ID", lFMWorkCentreID}})
         If lstResult.Count > 0 Then Return lstResult(0)
         Return New cls_VALLATRO_FMWorkCentre
     End Function
@@ -76,7 +76,7 @@ Public Class clsFMWorkCentre
     ''' The active formula work centre of that formula in that work centre, or an empty one.
     ''' </summary>
     Public Shared Function GetVALLATRO_FMWorkCentre(ByVal lFormulaID As Long, ByVal lWorkCentreID As Long, ByVal typConnection As IConnectionVars, ByVal bLoadWorkCentre As Boolean) As cls_VALLATRO_FMWorkCentre
-        Dim lstResult As List(Of cls_VALLATRO_FMWorkCentre) = GetVALLATRO_FMWorkCentres(" WHERE [FormulaID] = " & lFormulaID & " AND [WorkCentreID] = " & lWorkCentreID & " AND [Active] = " & CInt(YesNoType.Yes), typConnection, bLoadWorkCentre)
+        Dim lstResult As List(Of cls_VALLATRO_FMWorkCentre) = GetVALLATRO_FMWorkCentres(" WHERE [FormulaID] = @FormulaID AND [WorkCentreID] = @WorkCentreID AND [Active] = " & CInt(YesNoType.Yes), typConnection, bLoadWorkCentre, New Hashtable From {{"@FormulaID", lFormulaID}, {"@WorkCentreID", lWorkCentreID}})
         If lstResult.Count > 0 Then Return lstResult(0)
         Return New cls_VALLATRO_FMWorkCentre
     End Function
@@ -85,7 +85,7 @@ Public Class clsFMWorkCentre
     ''' Every active work centre of a formula, the default first.
     ''' </summary>
     Public Shared Function GetAllFMWorkCentres(ByVal lFormulaID As Long, ByVal typConnection As IConnectionVars, ByVal bLoadWorkCentre As Boolean) As List(Of cls_VALLATRO_FMWorkCentre)
-        Return GetVALLATRO_FMWorkCentres(" WHERE [FormulaID] = " & lFormulaID & " AND [Active] = " & CInt(YesNoType.Yes), typConnection, bLoadWorkCentre)
+        Return GetVALLATRO_FMWorkCentres(" WHERE [FormulaID] = @FormulaID AND [Active] = " & CInt(YesNoType.Yes), typConnection, bLoadWorkCentre, New Hashtable From {{"@FormulaID", lFormulaID}})
     End Function
 
     ''' <summary>

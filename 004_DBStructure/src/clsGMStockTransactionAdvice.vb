@@ -58,7 +58,7 @@ Public Class clsGMStockTransactionAdvice
                                                 ByVal sDeliveryDocketNo As String, ByVal sInvoiceNumber As String, ByVal sPOrderNumber As String,
                                                 ByRef sComments As String, ByVal typConnection As IConnectionVars) As Boolean
         Try
-            Dim dtsRequest As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT * FROM [GM_STROut_rec] WHERE [ID] = " & lTransactionRequestID)
+            Dim dtsRequest As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT * FROM [GM_STROut_rec] WHERE [ID] = @ID", "Table", New Hashtable From {{"@ID", lTransactionRequestID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsRequest)
                 Case TrueFalseErrorType._Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

@@ -113,7 +113,7 @@ Public Class clsJournalHeader
     Public Shared Function GetFMS_JournalHeader(ByVal lJournalID As Long, ByVal typConnection As IConnectionVars) As cls_FMS_JournalHeader
         Dim typJournal As New cls_FMS_JournalHeader
         Try
-            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [ID], [" & String.Join("], [", _sColumns) & "] FROM [FMS_JournalHeader] WHERE [ID] = " & lJournalID)
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [ID], [" & String.Join("], [", _sColumns) & "] FROM [FMS_JournalHeader] WHERE [ID] = @ID", "Table", New Hashtable From {{"@ID", lJournalID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

@@ -13,7 +13,7 @@ Public Class clsMFGFloorPlan
     Public Shared Function GetMFG_FloorPlan(ByVal lFloorPlanID As Long, ByVal typConnection As IConnectionVars) As cls_MFG_FloorPlan
         Dim typFloorPlan As New cls_MFG_FloorPlan
         Try
-            Dim dtsFloorPlan As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT * FROM [MFG_FloorPlan] WHERE [ID] = " & lFloorPlanID)
+            Dim dtsFloorPlan As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT * FROM [MFG_FloorPlan] WHERE [ID] = @ID", "Table", New Hashtable From {{"@ID", lFloorPlanID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsFloorPlan)
                 Case TrueFalseErrorType.False
                     Dim dtrRow As DataRow = dtsFloorPlan.Tables(0).Rows(0)

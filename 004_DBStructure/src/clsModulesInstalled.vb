@@ -17,8 +17,8 @@ Public Class clsModulesInstalled
                                         Optional ByVal bShowMessage As Boolean = False) As Boolean
         Dim bReturn As Boolean = False
         Try
-            Dim sSQL As String = " SELECT [Installed] FROM [ModulesAvailable] WHERE [ID] = " & CInt(eModule)
-            Dim dtsData As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+            Dim sSQL As String = " SELECT [Installed] FROM [ModulesAvailable] WHERE [ID] = @ID"
+            Dim dtsData As DataSet = typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@ID", CInt(eModule)}})
 
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsData)
                 Case TrueFalseErrorType._Error

@@ -44,17 +44,17 @@ Public Class clsPrincipal
     ''' The principal with this ID; unless bPrincipalOnly, its Customer is loaded too.
     ''' </summary>
     Public Shared Function GetPrincipal(ByVal typConnection As IConnectionVars, ByVal lPrincipalID As Long, Optional ByVal bPrincipalOnly As Boolean = False) As cls_WMS_Principal
-        Return GetPrincipal(typConnection, " WHERE [ID] = " & lPrincipalID, bPrincipalOnly)
+        Return GetPrincipal(typConnection, " WHERE [ID] = @ID", bPrincipalOnly, New Hashtable From {{"@ID", lPrincipalID}})
     End Function
 
     ''' <summary>
     ''' The first principal that sSearchClause (with its own WHERE) selects; a blank principal when
     ''' none does. Unless bPrincipalOnly, its Customer is loaded too.
     ''' </summary>
-    Public Shared Function GetPrincipal(ByVal typConnection As IConnectionVars, ByVal sSearchClause As String, Optional ByVal bPrincipalOnly As Boolean = False) As cls_WMS_Principal
+    Public Shared Function GetPrincipal(ByVal typConnection As IConnectionVars, ByVal sSearchClause As String, Optional ByVal bPrincipalOnly As Boolean = False, Optional ByVal htParameters As Hashtable = Nothing) As cls_WMS_Principal
         Dim typPrincipal As New cls_WMS_Principal
         Try
-            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_WMS_Principal(typConnection, sSearchClause))
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_WMS_Principal(typConnection, sSearchClause), "Table", htParameters)
             If typConnection.dbcConnector.DatasetIsEmpty(dtsDataset) = TrueFalseErrorType._Error Then
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 Return typPrincipal
@@ -80,17 +80,21 @@ Public Class clsPrincipal
         Try
             Dim sSQL As String = " SELECT TOP 2 [WMS_Principal].[ID], [Debtor].[DebtorNo] AS [Code], [Debtor].[DebtorName] AS [Description] " &
                                  " FROM [WMS_Principal] INNER JOIN [Debtor] ON [Debtor].[ID] = [WMS_Principal].[CustomerID] "
+            Dim htParameters As New Hashtable
             Select Case eSearch
                 Case AdvancedTextBox.eSearchField.ID
-                    sSQL &= " WHERE [WMS_Principal].[ID] = " & lID
+                    sSQL &= " WHERE [WMS_Principal].[ID] = @ID"
+                    htParameters.Add("@ID", lID)
                 Case AdvancedTextBox.eSearchField.Code
-                    sSQL &= " WHERE [Debtor].[DebtorNo] = " & chlHandler.DatabaseObject.Str2SQL(sCode)
+                    sSQL &= " WHERE [Debtor].[DebtorNo] = @Code"
+                    htParameters.Add("@Code", sCode)
                 Case AdvancedTextBox.eSearchField.Description
-                    sSQL &= " WHERE [Debtor].[DebtorName] = " & chlHandler.DatabaseObject.Str2SQL(sDescription)
+                    sSQL &= " WHERE [Debtor].[DebtorName] = @Description"
+                    htParameters.Add("@Description", sDescription)
                 Case Else
                     Return False
             End Select
-            Dim dtsDetails As DataSet = chlHandler.DatabaseObject.GetDataSet(sSQL)
+            Dim dtsDetails As DataSet = chlHandler.DatabaseObject.GetDataSet(sSQL, "Table", htParameters)
             Select Case chlHandler.DatabaseObject.DatasetIsEmpty(dtsDetails)
                 Case TrueFalseErrorType.Error
                     chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, chlHandler.DatabaseObject.GetErrorException, MsgBoxStyle.Critical)

@@ -32,10 +32,10 @@ Public Class clsProductWarehouse
     End Function
 
     ''' <summary>The first record sWhere selects; a blank one (ID 0) when none does.</summary>
-    Public Shared Function GetWMS_ProdWH(ByVal typConnection As IConnectionVars, ByVal sWhere As String, Optional ByVal bIncludeDescriptions As Boolean = False) As cls_WMS_ProdWH
+    Public Shared Function GetWMS_ProdWH(ByVal typConnection As IConnectionVars, ByVal sWhere As String, Optional ByVal bIncludeDescriptions As Boolean = False, Optional ByVal htParameters As Hashtable = Nothing) As cls_WMS_ProdWH
         Dim typProdWH As New cls_WMS_ProdWH
         Try
-            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_WMS_ProdWH(typConnection, sWhere, bIncludeDescriptions))
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_WMS_ProdWH(typConnection, sWhere, bIncludeDescriptions), "Table", htParameters)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType._Error
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
@@ -51,12 +51,12 @@ Public Class clsProductWarehouse
 
     ''' <summary>The record with this ID.</summary>
     Public Shared Function GetWMS_ProdWH(ByVal typConnection As IConnectionVars, ByVal lProdWHID As Long, Optional ByVal bIncludeDescriptions As Boolean = False) As cls_WMS_ProdWH
-        Return GetWMS_ProdWH(typConnection, " WHERE [ID] = " & lProdWHID, bIncludeDescriptions)
+        Return GetWMS_ProdWH(typConnection, " WHERE [ID] = @ID", bIncludeDescriptions, New Hashtable From {{"@ID", lProdWHID}})
     End Function
 
     ''' <summary>The record of the product in the warehouse for the principal.</summary>
     Public Shared Function GetWMS_ProdWH(ByVal lWarehouseID As Long, ByVal lPrincipalID As Long, ByVal lProductID As Long, ByVal typConnection As IConnectionVars) As cls_WMS_ProdWH
-        Return GetWMS_ProdWH(typConnection, " WHERE [WarehouseID] = " & lWarehouseID & " AND [PrincipalID] = " & lPrincipalID & " AND [ProductID] = " & lProductID, False)
+        Return GetWMS_ProdWH(typConnection, " WHERE [WarehouseID] = @WarehouseID AND [PrincipalID] = @PrincipalID AND [ProductID] = @ProductID", False, New Hashtable From {{"@WarehouseID", lWarehouseID}, {"@PrincipalID", lPrincipalID}, {"@ProductID", lProductID}})
     End Function
 
     ''' <summary>The ID of the product's record in the warehouse for the principal (0 when none).</summary>
@@ -69,23 +69,23 @@ Public Class clsProductWarehouse
     ''' when lPrincipalID is 0 (0 when none).
     ''' </summary>
     Public Shared Function GetProdWHID(ByVal typConnection As IConnectionVars, ByVal lProductID As Long, ByVal lWarehouseID As Long, ByVal lPrincipalID As Long) As Long
-        Dim sWhere As String = " WHERE [WarehouseID] = " & lWarehouseID & " AND [ProductID] = " & lProductID
-        If lPrincipalID <> 0 Then sWhere &= " AND [PrincipalID] = " & lPrincipalID
-        Return GetWMS_ProdWH(typConnection, sWhere & " ORDER BY [ID] ", False).ID
+        Dim sWhere As String = " WHERE [WarehouseID] = @WarehouseID AND [ProductID] = @ProductID"
+        If lPrincipalID <> 0 Then sWhere &= " AND [PrincipalID] = @PrincipalID"
+        Return GetWMS_ProdWH(typConnection, sWhere & " ORDER BY [ID] ", False, New Hashtable From {{"@WarehouseID", lWarehouseID}, {"@ProductID", lProductID}, {"@PrincipalID", lPrincipalID}}).ID
     End Function
 
     ''' <summary>Whether the warehouse holds a record of the product (active ones only unless bIncludeInactive).</summary>
     Public Shared Function IsValidProductInProdWH(ByVal lProductID As Long, ByVal lWarehouseID As Long, ByVal typConnection As IConnectionVars, Optional ByVal bIncludeInactive As Boolean = False) As Boolean
-        Dim sWhere As String = " WHERE [WarehouseID] = " & lWarehouseID & " AND [ProductID] = " & lProductID
+        Dim sWhere As String = " WHERE [WarehouseID] = @WarehouseID AND [ProductID] = @ProductID"
         If Not bIncludeInactive Then sWhere &= " AND [Active] = " & CInt(YesNoType.Yes)
-        Return GetWMS_ProdWH(typConnection, sWhere, False).ID > 0
+        Return GetWMS_ProdWH(typConnection, sWhere, False, New Hashtable From {{"@WarehouseID", lWarehouseID}, {"@ProductID", lProductID}}).ID > 0
     End Function
 
     ''' <summary>The product's stock in the warehouse that carries a grade (the bins' SOHQty of GradeID above 0).</summary>
     Public Shared Function getGradedQty(ByVal lWarehouseID As Long, ByVal lProductID As Long, ByVal typConnection As IConnectionVars) As Decimal
         Try
-            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet("SELECT SUM(SOHQty) AS GradedQty FROM WMS_ProdWHBatchBin WHERE WarehouseID = " & lWarehouseID &
-                                                                              " AND ProductID = " & lProductID & " AND GradeID > 0")
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet("SELECT SUM(SOHQty) AS GradedQty FROM WMS_ProdWHBatchBin WHERE WarehouseID = @WarehouseID" &
+                                                                              " AND ProductID = @ProductID AND GradeID > 0", "Table", New Hashtable From {{"@WarehouseID", lWarehouseID}, {"@ProductID", lProductID}})
             If typConnection.dbcConnector.DatasetIsEmpty(dtsDataset) = TrueFalseErrorType._False Then Return CDec(Val(dtsDataset.Tables(0).Rows(0).Item("GradedQty").ToString))
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)

@@ -12,7 +12,7 @@ Public Class clsPurchaseCredit
     Public Shared Function GetPurchaseCreditDetails(ByVal lPurchaseCreditID As Long, ByVal typConnection As IConnectionVars) As cls_PurchaseCredit
         Dim typPurchaseCredit As New cls_PurchaseCredit
         Try
-            Dim dtsCredit As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT * FROM [PurchaseCredit] WHERE [ID] = " & lPurchaseCreditID)
+            Dim dtsCredit As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT * FROM [PurchaseCredit] WHERE [ID] = @ID", "Table", New Hashtable From {{"@ID", lPurchaseCreditID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsCredit)
                 Case TrueFalseErrorType._Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

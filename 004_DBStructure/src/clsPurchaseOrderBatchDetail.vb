@@ -15,7 +15,7 @@ Public Class clsPurchaseOrderBatchDetail
     Public Shared Function GetPurchaseOrderBatchDetails(ByVal lPurchaseOrderID As Long, ByVal typConnection As IConnectionVars, Optional ByVal sGridName As String = "") As DataView
         Try
             Dim dtsBatches As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [PurchaseOrderBatchDetail].* FROM [PurchaseOrderBatchDetail] " &
-                                                                              " WHERE [PurchaseOrderID] = " & lPurchaseOrderID & " ORDER BY [PurchaseOrderLineID], [ID] ")
+                                                                              " WHERE [PurchaseOrderID] = @PurchaseOrderID ORDER BY [PurchaseOrderLineID], [ID] ", "Table", New Hashtable From {{"@PurchaseOrderID", lPurchaseOrderID}})
             If typConnection.dbcConnector.DatasetIsEmpty(dtsBatches) = TrueFalseErrorType._Error Then
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 Return Nothing

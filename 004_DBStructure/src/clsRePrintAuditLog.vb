@@ -23,7 +23,7 @@ Public Class clsRePrintAuditLog
     Public Shared Function GetRePrintAuditLog(ByVal eReportItem As enumLANTAVIAFormsReportItem, ByVal lReferenceID As Long, ByVal typConnection As IConnectionVars) As cls_RePrintAuditLog
         Dim typAuditLog As New cls_RePrintAuditLog With {.ReportItem = CInt(eReportItem), .ReferenceID = lReferenceID}
         Try
-            Dim dtsData As DataSet = typConnection.dbcConnector.GetDataSet("SELECT * FROM [RePrintAuditLog] WHERE [ReportItem] = " & CInt(eReportItem) & " AND [ReferenceID] = " & lReferenceID & " ORDER BY [PrintCount] DESC, [ID] DESC")
+            Dim dtsData As DataSet = typConnection.dbcConnector.GetDataSet("SELECT * FROM [RePrintAuditLog] WHERE [ReportItem] = @ReportItem AND [ReferenceID] = @ReferenceID ORDER BY [PrintCount] DESC, [ID] DESC", "Table", New Hashtable From {{"@ReportItem", CInt(eReportItem)}, {"@ReferenceID", lReferenceID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsData)
                 Case TrueFalseErrorType._Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

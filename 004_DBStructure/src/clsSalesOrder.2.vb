@@ -293,16 +293,20 @@ Partial Public Class clsSalesOrder
             Dim strSQLStatement As String = " SELECT "
             If eSearch <> AdvancedTextBox.eSearchField.ID Then strSQLStatement += " TOP 2 "
             strSQLStatement += " [SalesOrder].[ID], [SalesOrder].[OrderNo] AS [Code], [SalesOrder].[OrderNo] AS [Description] FROM [SalesOrder] "
+            Dim htParameters As New Hashtable
             If eSearch = AdvancedTextBox.eSearchField.ID Then
-                strSQLStatement += " WHERE [SalesOrder].[ID] = " & lID
+                strSQLStatement += " WHERE [SalesOrder].[ID] = @ID"
+                htParameters.Add("@ID", lID)
             ElseIf eSearch = AdvancedTextBox.eSearchField.Code Then
-                strSQLStatement += " WHERE [SalesOrder].[OrderNo] = " & chlHandler.DatabaseObject.Str2SQL(sCode)
+                strSQLStatement += " WHERE [SalesOrder].[OrderNo] = @Code"
+                htParameters.Add("@Code", sCode)
             ElseIf eSearch = AdvancedTextBox.eSearchField.Description Then
-                strSQLStatement += " WHERE [SalesOrder].[OrderNo] = " & chlHandler.DatabaseObject.Str2SQL(sDescription)
+                strSQLStatement += " WHERE [SalesOrder].[OrderNo] = @Description"
+                htParameters.Add("@Description", sDescription)
             Else
                 Return False
             End If
-            Dim dtsDetails As DataSet = chlHandler.DatabaseObject.GetDataSet(strSQLStatement)
+            Dim dtsDetails As DataSet = chlHandler.DatabaseObject.GetDataSet(strSQLStatement, "Table", htParameters)
             Select Case chlHandler.DatabaseObject.DatasetIsEmpty(dtsDetails)
                 Case TrueFalseErrorType.ErrorOccurred
                     chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, chlHandler.DatabaseObject.GetErrorException, MsgBoxStyle.Critical)

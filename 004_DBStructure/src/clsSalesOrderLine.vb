@@ -49,10 +49,10 @@ Public Class clsSalesOrderLine
     End Sub
 
     ' The lines sCondition selects, in line order; empty when none or on an error.
-    Private Shared Function GetLines(ByVal sCondition As String, ByVal typConnection As IConnectionVars) As cls_SalesOrderLine()
+    Private Shared Function GetLines(ByVal sCondition As String, ByVal typConnection As IConnectionVars, Optional ByVal htParameters As Hashtable = Nothing) As cls_SalesOrderLine()
         Dim lstLines As New List(Of cls_SalesOrderLine)
         Try
-            Dim dtsLines As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_SalesOrderLine(typConnection, sCondition & " ORDER BY [SalesOrderLine].[ID] ", False))
+            Dim dtsLines As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_SalesOrderLine(typConnection, sCondition & " ORDER BY [SalesOrderLine].[ID] ", False), "Table", htParameters)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsLines)
                 Case TrueFalseErrorType._Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
@@ -71,7 +71,7 @@ Public Class clsSalesOrderLine
     ''' The order's lines; with bIncludeBatchDetails each with its batch lines.
     ''' </summary>
     Public Shared Function GetSalesOrderLines(ByVal lSalesOrderID As Long, ByVal typConnection As IConnectionVars, Optional ByVal bIncludeBatchDetails As Boolean = False) As cls_SalesOrderLine()
-        Dim typLines As cls_SalesOrderLine() = GetLines(" WHERE [SalesOrderLine].[SalesOrderID] = " & lSalesOrderID, typConnection)
+        Dim typLines As cls_SalesOrderLine() = GetLines(" WHERE [SalesOrderLine].[SalesOrderID] = @SalesOrderID", typConnection, New Hashtable From {{"@SalesOrderID", lSalesOrderID}})
         If bIncludeBatchDetails AndAlso typLines.Length > 0 Then PopulateBatchDetails(typLines, lSalesOrderID, typConnection)
         Return typLines
     End Function
@@ -84,10 +84,10 @@ Public Class clsSalesOrderLine
     ''' </summary>
     Public Shared Function GetSalesOrderLinesDataset(ByVal lSalesOrderID As Long, ByVal typConnection As IConnectionVars, Optional ByVal bIncludeProductImage As Boolean = False,
                                                      Optional ByVal bOutstandingOnly As Boolean = False, Optional ByVal bShippedOnly As Boolean = False) As DataSet
-        Dim sCondition As String = " WHERE [SalesOrderLine].[SalesOrderID] = " & lSalesOrderID
+        Dim sCondition As String = " WHERE [SalesOrderLine].[SalesOrderID] = @SalesOrderID"
         If bOutstandingOnly Then sCondition &= " AND [SalesOrderLine].[QtyShipped] < [SalesOrderLine].[QtyOrdered] "
         If bShippedOnly Then sCondition &= " AND [SalesOrderLine].[QtyShipped] <> 0 "
-        Return typConnection.dbcConnector.GetDataSet(GetSQL_SalesOrderLine(typConnection, sCondition & " ORDER BY [SalesOrderLine].[LineNumber], [SalesOrderLine].[ID] ", bIncludeProductImage))
+        Return typConnection.dbcConnector.GetDataSet(GetSQL_SalesOrderLine(typConnection, sCondition & " ORDER BY [SalesOrderLine].[LineNumber], [SalesOrderLine].[ID] ", bIncludeProductImage), "Table", New Hashtable From {{"@SalesOrderID", lSalesOrderID}})
     End Function
 
     ''' <summary>
@@ -119,7 +119,11 @@ Public Class clsSalesOrderLine
     ''' <summary>The lines with these IDs, each with its batch lines.</summary>
     Public Shared Function GetSalesOrderLines(ByVal lstLineIDs As List(Of Long), ByVal typConnection As IConnectionVars) As cls_SalesOrderLine()
         If lstLineIDs Is Nothing OrElse lstLineIDs.Count = 0 Then Return New cls_SalesOrderLine() {}
-        Dim typLines As cls_SalesOrderLine() = GetLines(" WHERE [SalesOrderLine].[ID] IN (" & String.Join(", ", lstLineIDs) & ") ", typConnection)
+        Dim htParameters As New Hashtable
+        For iLine As Integer = 0 To lstLineIDs.Count - 1
+            htParameters.Add("@ID" & iLine, lstLineIDs(iLine))
+        Next
+        Dim typLines As cls_SalesOrderLine() = GetLines(" WHERE [SalesOrderLine].[ID] IN (" & String.Join(", ", htParameters.Keys.Cast(Of String)) & ") ", typConnection, htParameters)
         If typLines.Length > 0 Then PopulateBatchDetails(typLines, typLines(0).SalesOrderID, typConnection)
         Return typLines
     End Function

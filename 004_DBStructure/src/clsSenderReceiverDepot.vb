@@ -10,10 +10,10 @@ Public Class clsSenderReceiverDepot
     Public Shared Function GetSenderReceiverDepot_byArea(ByVal lSenderReceiverID As Long, ByVal lAreaID As Long, ByVal typConnection As IConnectionVars) As cls_SenderReceiverDepot
         Dim typDepot As New cls_SenderReceiverDepot
         Try
-            Dim sSQL As String = "SELECT SRD.* FROM [SenderReceiverDepot] AS SRD WHERE SRD.[SenderReceiverID] = " & lSenderReceiverID &
-                                 " AND EXISTS (SELECT 1 FROM [PickupDeliveryAreaDepot] AS AD WHERE AD.[PickupDeliveryAreaID] = " & lAreaID & " AND AD.[DepotID] = SRD.[DepotID])" &
+            Dim sSQL As String = "SELECT SRD.* FROM [SenderReceiverDepot] AS SRD WHERE SRD.[SenderReceiverID] = @SenderReceiverID" &
+                                 " AND EXISTS (SELECT 1 FROM [PickupDeliveryAreaDepot] AS AD WHERE AD.[PickupDeliveryAreaID] = @AreaID AND AD.[DepotID] = SRD.[DepotID])" &
                                  " ORDER BY SRD.[IsDefault] DESC, SRD.[Distance], SRD.[ID]"
-            Dim dtsDepots As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+            Dim dtsDepots As DataSet = typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@SenderReceiverID", lSenderReceiverID}, {"@AreaID", lAreaID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDepots)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

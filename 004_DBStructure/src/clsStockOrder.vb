@@ -407,7 +407,7 @@ Partial Public Class clsStockOrder
             ' The next back order number of the order number, as wide as the current one.
             Dim htParameters As New Hashtable
             Dim iNext As Integer = 0
-            Dim dtsNumbers As DataSet = typConnection.dbcConnector.GetDataSet("SELECT BackOrderNo FROM StockOrder WHERE OrderNo = " & typConnection.dbcConnector.Str2SQL(typStockOrder.OrderNo))
+            Dim dtsNumbers As DataSet = typConnection.dbcConnector.GetDataSet("SELECT BackOrderNo FROM StockOrder WHERE OrderNo = @OrderNo", "Table", New Hashtable From {{"@OrderNo", typStockOrder.OrderNo}})
             If typConnection.dbcConnector.DatasetIsEmpty(dtsNumbers) = TrueFalseErrorType._False Then
                 For Each row As DataRow In dtsNumbers.Tables(0).Rows
                     iNext = Math.Max(iNext, CInt(Val(row.Item("BackOrderNo").ToString)) + 1)
@@ -519,9 +519,9 @@ Partial Public Class clsStockOrder
             Dim sSQL As String = "SELECT TOP 1 [StockOrderBatchDetail].[ID] FROM [StockOrderBatchDetail] " &
                                  " INNER JOIN [StockOrder] ON [StockOrder].[ID] = [StockOrderBatchDetail].[StockOrderID] " &
                                  " INNER JOIN [WMS_Warehouse] ON [WMS_Warehouse].[ID] = [StockOrder].[WarehouseID] " &
-                                 " WHERE [StockOrderBatchDetail].[StockOrderID] = " & lStockOrderID & " AND [StockOrderBatchDetail].[QtyReceived] <> 0 " &
+                                 " WHERE [StockOrderBatchDetail].[StockOrderID] = @StockOrderID AND [StockOrderBatchDetail].[QtyReceived] <> 0 " &
                                  " AND [WMS_Warehouse].[CrossDockBinLocationID] > 0 AND [StockOrderBatchDetail].[BinLocationID] = [WMS_Warehouse].[CrossDockBinLocationID] "
-            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@StockOrderID", lStockOrderID}})
             Dim eResult As TrueFalseErrorType = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
             Select Case eResult
                 Case TrueFalseErrorType.False
@@ -546,17 +546,17 @@ Partial Public Class clsStockOrder
     ''' </summary>
     Public Shared Function CreateCrossDockCustomerOrder(typStockOrder As cls_StockOrder, typRePriceConsignment As IRepriceConsignment, typConnection As LANTAVIA.Interfaces.IConnectionVars) As Boolean
         Try
-            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet("SELECT TOP 1 [ID] FROM [CustomerOrder] WHERE [StockOrderID] = " & typStockOrder.ID)
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet("SELECT TOP 1 [ID] FROM [CustomerOrder] WHERE [StockOrderID] = @StockOrderID", "Table", New Hashtable From {{"@StockOrderID", typStockOrder.ID}})
             If typConnection.dbcConnector.DatasetIsEmpty(dtsDataset) <> TrueFalseErrorType.True Then Return (typConnection.dbcConnector.DatasetIsEmpty(dtsDataset) = TrueFalseErrorType.False)
 
             Dim sSQL As String = "SELECT [StockOrderLine].[ProductID], [StockOrderLine].[ProductUOMID], MIN([StockOrderLine].[LineNumber]) AS [LineNumber], " &
                                  " SUM([StockOrderBatchDetail].[QtyReceived]) AS [QtyReceived], SUM([StockOrderBatchDetail].[SOHQtyReceived]) AS [SOHQtyReceived] " &
                                  " FROM [StockOrderBatchDetail] INNER JOIN [StockOrderLine] ON [StockOrderLine].[ID] = [StockOrderBatchDetail].[StockOrderLineID] " &
-                                 " INNER JOIN [WMS_Warehouse] ON [WMS_Warehouse].[ID] = " & typStockOrder.WarehouseID & " " &
-                                 " WHERE [StockOrderBatchDetail].[StockOrderID] = " & typStockOrder.ID & " AND [StockOrderBatchDetail].[QtyReceived] <> 0 " &
+                                 " INNER JOIN [WMS_Warehouse] ON [WMS_Warehouse].[ID] = @WarehouseID " &
+                                 " WHERE [StockOrderBatchDetail].[StockOrderID] = @StockOrderID AND [StockOrderBatchDetail].[QtyReceived] <> 0 " &
                                  " AND [StockOrderBatchDetail].[BinLocationID] = [WMS_Warehouse].[CrossDockBinLocationID] " &
                                  " GROUP BY [StockOrderLine].[ProductID], [StockOrderLine].[ProductUOMID] "
-            dtsDataset = typConnection.dbcConnector.GetDataSet(sSQL)
+            dtsDataset = typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@WarehouseID", typStockOrder.WarehouseID}, {"@StockOrderID", typStockOrder.ID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType.True
                     Return True
@@ -637,7 +637,7 @@ Partial Public Class clsStockOrder
         Try
             Dim htParameters As New Hashtable From {{"@ID", lStockOrderID}}
             If bCheckNotReceipted Then
-                Dim dtsReceived As DataSet = typConnection.dbcConnector.GetDataSet("SELECT TOP 1 [ID] FROM [StockOrderLine] WHERE [StockOrderID] = " & lStockOrderID & " AND [QtyReceived] <> 0")
+                Dim dtsReceived As DataSet = typConnection.dbcConnector.GetDataSet("SELECT TOP 1 [ID] FROM [StockOrderLine] WHERE [StockOrderID] = @ID AND [QtyReceived] <> 0", "Table", htParameters)
                 If typConnection.dbcConnector.DatasetIsEmpty(dtsReceived) <> TrueFalseErrorType.True Then Return False
             End If
             If _lCancelledOpStatusID = 0 Then _lCancelledOpStatusID = clsParamVar.GetID(typConnection, "STOCK_ORDER_STATUS", eStockOrderStatus.Cancelled, ReturnTypes.ID, False)
@@ -807,16 +807,20 @@ Partial Public Class clsStockOrder
             Dim strSQLStatement As String = " SELECT "
             If eSearch <> AdvancedTextBox.eSearchField.ID Then strSQLStatement += " TOP 2 "
             strSQLStatement += " [StockOrder].[ID], [StockOrder].[OrderNo] AS [Code], [StockOrder].[Reference] AS [Description] FROM [StockOrder] "
+            Dim htParameters As New Hashtable
             If eSearch = AdvancedTextBox.eSearchField.ID Then
-                strSQLStatement += " WHERE [StockOrder].[ID] = " & lID
+                strSQLStatement += " WHERE [StockOrder].[ID] = @ID"
+                htParameters.Add("@ID", lID)
             ElseIf eSearch = AdvancedTextBox.eSearchField.Code Then
-                strSQLStatement += " WHERE [StockOrder].[OrderNo] = " & chlHandler.DatabaseObject.Str2SQL(sCode)
+                strSQLStatement += " WHERE [StockOrder].[OrderNo] = @Code"
+                htParameters.Add("@Code", sCode)
             ElseIf eSearch = AdvancedTextBox.eSearchField.Description Then
-                strSQLStatement += " WHERE [StockOrder].[Reference] = " & chlHandler.DatabaseObject.Str2SQL(sDescription)
+                strSQLStatement += " WHERE [StockOrder].[Reference] = @Description"
+                htParameters.Add("@Description", sDescription)
             Else
                 Return False
             End If
-            Dim dtsDetails As DataSet = chlHandler.DatabaseObject.GetDataSet(strSQLStatement)
+            Dim dtsDetails As DataSet = chlHandler.DatabaseObject.GetDataSet(strSQLStatement, "Table", htParameters)
             Select Case chlHandler.DatabaseObject.DatasetIsEmpty(dtsDetails)
                 Case TrueFalseErrorType.ErrorOccurred
                     chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, chlHandler.DatabaseObject.GetErrorException, MsgBoxStyle.Critical)

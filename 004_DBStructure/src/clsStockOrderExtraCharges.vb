@@ -46,7 +46,7 @@ Public Class clsStockOrderExtraCharges
     ''' <summary>The charge rows of one stock order; Nothing on an exception.</summary>
     Public Shared Function GetStockOrderExtraCharges(ByVal lStockOrderID As Long, ByVal typConnection As IConnectionVars) As DataSet
         Try
-            Return typConnection.dbcConnector.GetDataSet(GetSQL_StockOrderExtraCharges(typConnection, " WHERE [StockOrderID] = " & lStockOrderID & " ORDER BY [ChargePriority], [ID] "))
+            Return typConnection.dbcConnector.GetDataSet(GetSQL_StockOrderExtraCharges(typConnection, " WHERE [StockOrderID] = @StockOrderID ORDER BY [ChargePriority], [ID] "), "Table", New Hashtable From {{"@StockOrderID", lStockOrderID}})
         Catch objException As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, objException, MsgBoxStyle.Critical)
         End Try

@@ -12,7 +12,7 @@ Public Class clsSupport_Notes
     Public Shared Function GetSupport_Notes(ByVal lSupportNoteID As Long, ByVal typConnection As IConnectionVars) As cls_Support_Notes
         Dim typSupportNote As New cls_Support_Notes
         Try
-            Dim dtsData As DataSet = typConnection.dbcConnector.GetDataSet("SELECT * FROM [Support_Notes] WHERE [ID] = " & lSupportNoteID)
+            Dim dtsData As DataSet = typConnection.dbcConnector.GetDataSet("SELECT * FROM [Support_Notes] WHERE [ID] = @ID", "Table", New Hashtable From {{"@ID", lSupportNoteID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsData)
                 Case TrueFalseErrorType._Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

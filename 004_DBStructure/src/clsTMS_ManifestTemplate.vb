@@ -8,10 +8,10 @@ Public Class clsTMS_ManifestTemplate
     ''' The first template matching sSearchClause (a complete clause with its own WHERE); a new one
     ''' (ID 0) when none.
     ''' </summary>
-    Public Shared Function GetTMS_Manifest(ByVal sSearchClause As String, ByVal typConnection As IConnectionVars) As cls_TMS_ManifestTemplate
+    Public Shared Function GetTMS_Manifest(ByVal sSearchClause As String, ByVal typConnection As IConnectionVars, Optional ByVal htParameters As Hashtable = Nothing) As cls_TMS_ManifestTemplate
         Dim typTemplate As New cls_TMS_ManifestTemplate
         Try
-            Dim dtsTemplate As DataSet = typConnection.dbcConnector.GetDataSet("SELECT * FROM [TMS_ManifestTemplate] " & sSearchClause)
+            Dim dtsTemplate As DataSet = typConnection.dbcConnector.GetDataSet("SELECT * FROM [TMS_ManifestTemplate] " & sSearchClause, "Table", htParameters)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsTemplate)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
@@ -54,7 +54,7 @@ Public Class clsTMS_ManifestTemplate
     Public Shared Function CreateManifest(ByVal lTemplateID As Long, ByVal dtDate As Date, ByVal typConnection As IConnectionVars, ByRef lManifestID As Long,
                                           Optional ByVal bWithinTxn As Boolean = False, Optional ByVal bCopyDriverAndFleet As Boolean = True) As Boolean
         Try
-            Dim typTemplate As cls_TMS_ManifestTemplate = GetTMS_Manifest(" WHERE [ID] = " & lTemplateID, typConnection)
+            Dim typTemplate As cls_TMS_ManifestTemplate = GetTMS_Manifest(" WHERE [ID] = @ID", typConnection, New Hashtable From {{"@ID", lTemplateID}})
             If typTemplate.ID = 0 Then Return False
             Dim typManifest As New cls_TMS_Manifest
             With typManifest

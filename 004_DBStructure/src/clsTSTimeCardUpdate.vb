@@ -42,8 +42,9 @@ Public Class clsTSTimeCardUpdate
     Public Shared Function InsertVALLATRO_TSTimeCardUpdate(ByVal typUpdate As cls_VALLATRO_TSTimeCardUpdate, ByVal typConnection As IConnectionVars) As Boolean
         Try
             With typUpdate
+                Dim htParameters As New Hashtable From {{"@WorkCentreID", .WorkCentreID}, {"@ShiftID", .ShiftID}, {"@ShiftStartDate", If(.ShiftStartDate.Year > 1900, CObj(.ShiftStartDate), DBNull.Value)}, {"@TimeCardsUpdatedFlag", CInt(.TimeCardsUpdatedFlag)}}
                 If Not typConnection.dbcConnector.ExecSQL(" INSERT INTO [VALLATRO_TSTimeCardUpdate] ([WorkCentreID], [ShiftID], [ShiftStartDate], [TimeCardsUpdatedFlag]) VALUES (" &
-                                                          .WorkCentreID & ", " & .ShiftID & ", " & typConnection.dbcConnector.Date2SQL(.ShiftStartDate) & ", " & CInt(.TimeCardsUpdatedFlag) & ") ") Then
+                                                          "@WorkCentreID, @ShiftID, @ShiftStartDate, @TimeCardsUpdatedFlag) ", htParameters) Then
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                     Return False
                 End If
@@ -59,9 +60,10 @@ Public Class clsTSTimeCardUpdate
     Public Shared Function UpdateVALLATRO_TSTimeCardUpdate(ByVal typUpdate As cls_VALLATRO_TSTimeCardUpdate, ByVal typConnection As IConnectionVars) As Boolean
         Try
             With typUpdate
-                If typConnection.dbcConnector.ExecSQL(" UPDATE [VALLATRO_TSTimeCardUpdate] SET [WorkCentreID] = " & .WorkCentreID & ", [ShiftID] = " & .ShiftID &
-                                                      ", [ShiftStartDate] = " & typConnection.dbcConnector.Date2SQL(.ShiftStartDate) & ", [TimeCardsUpdatedFlag] = " & CInt(.TimeCardsUpdatedFlag) &
-                                                      " WHERE [ID] = " & .ID) Then Return True
+                Dim htParameters As New Hashtable From {{"@WorkCentreID", .WorkCentreID}, {"@ShiftID", .ShiftID}, {"@ShiftStartDate", If(.ShiftStartDate.Year > 1900, CObj(.ShiftStartDate), DBNull.Value)}, {"@TimeCardsUpdatedFlag", CInt(.TimeCardsUpdatedFlag)}, {"@ID", .ID}}
+                If typConnection.dbcConnector.ExecSQL(" UPDATE [VALLATRO_TSTimeCardUpdate] SET [WorkCentreID] = @WorkCentreID, [ShiftID] = @ShiftID" &
+                                                      ", [ShiftStartDate] = @ShiftStartDate, [TimeCardsUpdatedFlag] = @TimeCardsUpdatedFlag" &
+                                                      " WHERE [ID] = @ID", htParameters) Then Return True
             End With
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
         Catch ex As Exception

@@ -18,7 +18,7 @@ Public Class clsWebConsignmentField
     Public Shared Function GetWebConsignmentFields(ByVal lWebUserID As Long, ByVal typConnection As IConnectionVars) As List(Of cls_WebConsignmentField)
         Dim lstFields As New List(Of cls_WebConsignmentField)
         Try
-            Dim dtsFields As DataSet = typConnection.dbcConnector.GetDataSet("SELECT [ID], [WebUserID], [ConsignmentFieldID] FROM [WebConsignmentField] WHERE [WebUserID] = " & lWebUserID & " ORDER BY [ID]")
+            Dim dtsFields As DataSet = typConnection.dbcConnector.GetDataSet("SELECT [ID], [WebUserID], [ConsignmentFieldID] FROM [WebConsignmentField] WHERE [WebUserID] = @WebUserID ORDER BY [ID]", "Table", New Hashtable From {{"@WebUserID", lWebUserID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsFields)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
