@@ -17,9 +17,9 @@ Public Class clsAccount
         Dim typAccount As New cls_FMS_Account
         Try
             Dim sSQL As String = " SELECT * FROM ( SELECT [FMS_Account].[ID], " & clsCommonFunctions.GetSQL_MLField(typConnection, "AccountName", "FMS_Account", "FMS_Account_ML", "AccountName") &
-                                 " FROM [FMS_Account] LEFT JOIN [FMS_Account_ML] ON ([FMS_Account_ML].[FMS_AccountID] = [FMS_Account].[ID] AND [FMS_Account_ML].[LanguageID] = " & typConnection.chlHandler.Language.CurrentLanguageID & ")" &
+                                 " FROM [FMS_Account] LEFT JOIN [FMS_Account_ML] ON ([FMS_Account_ML].[FMS_AccountID] = [FMS_Account].[ID] AND [FMS_Account_ML].[LanguageID] = @LanguageID)" &
                                  " ) AS [FMS_Account] " & sCondition
-            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@LanguageID", typConnection.chlHandler.Language.CurrentLanguageID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

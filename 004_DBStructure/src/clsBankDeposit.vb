@@ -19,9 +19,9 @@ Public Class clsBankDeposit
         Try
             Dim sSQL As String = " DECLARE @DepositNo AS NVARCHAR(50) " & vbNewLine
             sSQL &= " SET @DepositNo = (" & clsCommonFunctions.GenerateNumber(typConnection, clsAutoNumber.BankDeposit) & ") " & vbNewLine
-            sSQL &= " INSERT INTO [FMS_BankDeposit] ([DepositNo], [DepositDate], [BankAccountID], [UserID]) VALUES (@DepositNo, GETDATE(), " & typBankDeposit.BankAccountID & ", " & typBankDeposit.UserID & ") "
+            sSQL &= " INSERT INTO [FMS_BankDeposit] ([DepositNo], [DepositDate], [BankAccountID], [UserID]) VALUES (@DepositNo, GETDATE(), @BankAccountID, @UserID) "
             bResult = typConnection.dbcConnector.BeginTransaction()
-            If bResult Then bResult = typConnection.dbcConnector.ExecTransaction(sSQL)
+            If bResult Then bResult = typConnection.dbcConnector.ExecTransaction(sSQL, New Hashtable From {{"@BankAccountID", typBankDeposit.BankAccountID}, {"@UserID", typBankDeposit.UserID}})
             Dim lDepositID As Long = If(bResult, typConnection.dbcConnector.Identity, 0)
             If lDepositID < 1 Then bResult = False
             If bResult AndAlso typBankDeposit._CashReceiptIDs IsNot Nothing Then
@@ -32,7 +32,7 @@ Public Class clsBankDeposit
             End If
             If bResult Then bResult = typConnection.dbcConnector.CommitTransaction()
             If bResult Then
-                Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [DepositNo] FROM [FMS_BankDeposit] WHERE [ID] = " & lDepositID)
+                Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [DepositNo] FROM [FMS_BankDeposit] WHERE [ID] = @ID", "Table", New Hashtable From {{"@ID", lDepositID}})
                 If typConnection.dbcConnector.DatasetIsEmpty(dtsDataset) = TrueFalseErrorType.False Then typBankDeposit.DepositNo = dtsDataset.Tables(0).Rows(0)("DepositNo").ToString
             Else
                 typConnection.dbcConnector.RollbackTransaction()

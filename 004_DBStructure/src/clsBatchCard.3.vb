@@ -157,7 +157,7 @@ Partial Public Class clsBatchCard
     Public Shared Function GetVALLATRO_BatchCard(ByVal lBatchCardID As Long, ByVal typConnection As IConnectionVars, Optional ByVal bLoadDetails As Boolean = False, Optional ByVal bLoadWorkCentre As Boolean = False) As cls_VALLATRO_BatchCard
         Dim typBatchCard As New cls_VALLATRO_BatchCard
         Try
-            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_VALLATRO_BatchCard(typConnection, " WHERE BC.[ID] = " & lBatchCardID))
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_VALLATRO_BatchCard(typConnection, " WHERE BC.[ID] = @ID"), "Table", New Hashtable From {{"@ID", lBatchCardID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
@@ -173,7 +173,7 @@ Partial Public Class clsBatchCard
                         typBatchCard.FMWorkCentre = clsFMWorkCentre.GetVALLATRO_FMWorkCentre(typBatchCard.FMWorkCentreID, typConnection, True)
                     End If
                     If bLoadDetails Then
-                        Dim dtvProducts As New DataView(typConnection.dbcConnector.GetDataSet(clsBatchCardProduct.GetSQL_VALLATRO_BatchCardProduct(typConnection, " WHERE [BatchCardID] = " & typBatchCard.ID)).Tables(0))
+                        Dim dtvProducts As New DataView(typConnection.dbcConnector.GetDataSet(clsBatchCardProduct.GetSQL_VALLATRO_BatchCardProduct(typConnection, " WHERE [BatchCardID] = @BatchCardID"), "Table", New Hashtable From {{"@BatchCardID", typBatchCard.ID}}).Tables(0))
                         For iRow As Integer = 0 To dtvProducts.Count - 1
                             typBatchCard.FinishedProducts.Add(clsBatchCardProduct.Populate_VALLATRO_BatchCardProduct(dtvProducts, typConnection, iRow))
                         Next
@@ -387,8 +387,9 @@ Partial Public Class clsBatchCard
         Return sSQL
     End Function
 
-    Private Shared Function GetSQL_InsertHistory(ByVal lBatchCardID As Long, ByVal eAction As eBatchCardHistoryAction, ByVal typConnection As IConnectionVars) As String
-        Return " INSERT INTO [VALLATRO_BatchCardHistory] ([LogWhen], [ActionType], [UserID], [BatchCardID]) VALUES (" & typConnection.dbcConnector.Date2SQL(Now) & ", " & CInt(eAction) & ", " & typConnection.chlHandler.UserID & ", " & lBatchCardID & ") " & vbNewLine
+    Private Shared Function ExecInsertHistory(ByVal lBatchCardID As Long, ByVal eAction As eBatchCardHistoryAction, ByVal typConnection As IConnectionVars) As Boolean
+        Return typConnection.dbcConnector.ExecTransaction(" INSERT INTO [VALLATRO_BatchCardHistory] ([LogWhen], [ActionType], [UserID], [BatchCardID]) VALUES (@LogWhen, " & CInt(eAction) & ", @UserID, @BatchCardID) " & vbNewLine,
+                                                          New Hashtable From {{"@LogWhen", Now}, {"@UserID", typConnection.chlHandler.UserID}, {"@BatchCardID", lBatchCardID}})
     End Function
 
     Private Shared Function FinishTransaction(ByVal bOK As Boolean, ByVal bInTransaction As Boolean, ByVal typConnection As IConnectionVars) As Boolean
@@ -430,14 +431,14 @@ Partial Public Class clsBatchCard
                 typBatchCard._OrigWarehouseID = typBatchCard.WarehouseID
                 If bMakeThisTheTop OrElse typBatchCard.TopMostBatchCardID = 0 Then
                     typBatchCard.TopMostBatchCardID = typBatchCard.ID
-                    bOK = typConnection.dbcConnector.ExecTransaction(" UPDATE [VALLATRO_BatchCard] SET [TopMostBatchCardID] = " & typBatchCard.ID & " WHERE [ID] = " & typBatchCard.ID)
+                    bOK = typConnection.dbcConnector.ExecTransaction(" UPDATE [VALLATRO_BatchCard] SET [TopMostBatchCardID] = @ID WHERE [ID] = @ID", New Hashtable From {{"@ID", typBatchCard.ID}})
                 End If
             End If
             If bOK Then bOK = clsBatchCardLine.SaveBatchCardLines(typBatchCard, typConnection)
             If bOK Then bOK = clsBatchCardProcLine.SaveBatchCardProcLines(typBatchCard, typConnection)
             If bOK Then bOK = clsBatchCardProduct.SaveBatchCardProducts(typBatchCard, typConnection)
             If bOK Then bOK = ReApplyCommittments(typBatchCard.ID, IsForecastStatus(typBatchCard.StatusID, typConnection), typBatchCard.WarehouseID, typConnection)
-            If bOK Then bOK = typConnection.dbcConnector.ExecTransaction(GetSQL_InsertHistory(typBatchCard.ID, eBatchCardHistoryAction.Created, typConnection))
+            If bOK Then bOK = ExecInsertHistory(typBatchCard.ID, eBatchCardHistoryAction.Created, typConnection)
             If bOK AndAlso typBatchCard._CreateSubBatches Then
                 If lTopMostMasterBatchID = 0 Then lTopMostMasterBatchID = typBatchCard._TopMostMasterBatchID
                 bOK = CreateSubBatchCards(typBatchCard, typBatchCard._CreateAllLevels, lstUseFormWorkCentres, lTopMostMasterBatchID, typBatchCard.TopMostBatchCardID, typConnection,
@@ -473,7 +474,7 @@ Partial Public Class clsBatchCard
             If bOK Then bOK = clsBatchCardProcLine.SaveBatchCardProcLines(typBatchCard, typConnection)
             If bOK Then bOK = clsBatchCardProduct.SaveBatchCardProducts(typBatchCard, typConnection)
             If bOK Then bOK = ReApplyCommittments(typBatchCard.ID, IsForecastStatus(typBatchCard.StatusID, typConnection), typBatchCard.WarehouseID, typConnection)
-            If bOK Then bOK = typConnection.dbcConnector.ExecTransaction(GetSQL_InsertHistory(typBatchCard.ID, eBatchCardHistoryAction.Updated, typConnection))
+            If bOK Then bOK = ExecInsertHistory(typBatchCard.ID, eBatchCardHistoryAction.Updated, typConnection)
             If bOK Then
                 typBatchCard._OrigStatusID = typBatchCard.StatusID
                 typBatchCard._OrigWarehouseID = typBatchCard.WarehouseID
@@ -504,9 +505,9 @@ Partial Public Class clsBatchCard
 
             bOK = True
             If Not bKeepChildren Then
-                Dim sSQL As String = " SELECT [ID] FROM [VALLATRO_BatchCard] WHERE [ParentBatchCardID] = " & lBatchCardID & " AND [StatusID] <> " & lCancelledID
-                If lMasterBatchID > 0 Then sSQL &= " AND [MasterBatchID] = " & lMasterBatchID
-                Dim dtsChildren As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+                Dim sSQL As String = " SELECT [ID] FROM [VALLATRO_BatchCard] WHERE [ParentBatchCardID] = @ParentBatchCardID AND [StatusID] <> @StatusID"
+                If lMasterBatchID > 0 Then sSQL &= " AND [MasterBatchID] = @MasterBatchID"
+                Dim dtsChildren As DataSet = typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@ParentBatchCardID", lBatchCardID}, {"@StatusID", lCancelledID}, {"@MasterBatchID", lMasterBatchID}})
                 Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsChildren)
                     Case TrueFalseErrorType.Error
                         bOK = False
@@ -520,8 +521,9 @@ Partial Public Class clsBatchCard
 
             If bOK AndAlso typBatchCard.StatusID <> lCancelledID Then
                 bOK = RollbackCommitments(lBatchCardID, typBatchCard.WarehouseID, IsForecastStatus(typBatchCard.StatusID, typConnection), typConnection)
-                If bOK Then bOK = typConnection.dbcConnector.ExecTransaction(" UPDATE [VALLATRO_BatchCard] SET [StatusID] = " & lCancelledID & ", [LastUpdated] = " & typConnection.dbcConnector.Date2SQL(Now) & ", [LastUserID] = " & typConnection.chlHandler.UserID & " WHERE [ID] = " & lBatchCardID)
-                If bOK AndAlso bLogCancel Then bOK = typConnection.dbcConnector.ExecTransaction(GetSQL_InsertHistory(lBatchCardID, eBatchCardHistoryAction.Cancelled, typConnection))
+                If bOK Then bOK = typConnection.dbcConnector.ExecTransaction(" UPDATE [VALLATRO_BatchCard] SET [StatusID] = @StatusID, [LastUpdated] = @LastUpdated, [LastUserID] = @LastUserID WHERE [ID] = @ID",
+                                                                   New Hashtable From {{"@StatusID", lCancelledID}, {"@LastUpdated", Now}, {"@LastUserID", typConnection.chlHandler.UserID}, {"@ID", lBatchCardID}})
+                If bOK AndAlso bLogCancel Then bOK = ExecInsertHistory(lBatchCardID, eBatchCardHistoryAction.Cancelled, typConnection)
             End If
             If lblProgress IsNot Nothing Then lblProgress.Text = typBatchCard.BatchNumber
             If Not bOK Then typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
@@ -546,11 +548,12 @@ Partial Public Class clsBatchCard
             If typBatchCard.ID > 0 AndAlso IsForecastStatus(typBatchCard.StatusID, typConnection) Then
                 Dim lEnteredID As Long = CLng(Val(clsBatchCardStatusVar.GetValue(eBatchCardStatus.Entered, typConnection, ReturnTypes.ID)))
                 bOK = RollbackCommitments(lBatchCardID, typBatchCard.WarehouseID, True, typConnection)
-                If bOK Then bOK = typConnection.dbcConnector.ExecTransaction(" UPDATE [VALLATRO_BatchCard] SET [StatusID] = " & lEnteredID & ", [LastUpdated] = " & typConnection.dbcConnector.Date2SQL(Now) & ", [LastUserID] = " & typConnection.chlHandler.UserID & " WHERE [ID] = " & lBatchCardID)
+                If bOK Then bOK = typConnection.dbcConnector.ExecTransaction(" UPDATE [VALLATRO_BatchCard] SET [StatusID] = @StatusID, [LastUpdated] = @LastUpdated, [LastUserID] = @LastUserID WHERE [ID] = @ID",
+                                                                   New Hashtable From {{"@StatusID", lEnteredID}, {"@LastUpdated", Now}, {"@LastUserID", typConnection.chlHandler.UserID}, {"@ID", lBatchCardID}})
                 If bOK Then bOK = ReApplyCommittments(lBatchCardID, False, typBatchCard.WarehouseID, typConnection)
             End If
             If bOK AndAlso bIncludeChildren AndAlso typBatchCard.ID > 0 Then
-                Dim dtsChildren As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [ID] FROM [VALLATRO_BatchCard] WHERE [ParentBatchCardID] = " & lBatchCardID)
+                Dim dtsChildren As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [ID] FROM [VALLATRO_BatchCard] WHERE [ParentBatchCardID] = @ParentBatchCardID", "Table", New Hashtable From {{"@ParentBatchCardID", lBatchCardID}})
                 Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsChildren)
                     Case TrueFalseErrorType.Error
                         bOK = False
@@ -694,7 +697,7 @@ Partial Public Class clsBatchCard
             If typBatchCard.BatchCardMaterials IsNot Nothing Then
                 lstMaterials.AddRange(typBatchCard.BatchCardMaterials)
             ElseIf typBatchCard.ID > 0 Then
-                Dim dtsMaterials As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [ProductID], [Quantity], [UOMID] FROM [VALLATRO_BatchCardMaterial] WHERE [BatchCardID] = " & typBatchCard.ID)
+                Dim dtsMaterials As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [ProductID], [Quantity], [UOMID] FROM [VALLATRO_BatchCardMaterial] WHERE [BatchCardID] = @BatchCardID", "Table", New Hashtable From {{"@BatchCardID", typBatchCard.ID}})
                 If typConnection.dbcConnector.DatasetIsEmpty(dtsMaterials) = TrueFalseErrorType.False Then
                     For Each dtrMaterial As DataRow In dtsMaterials.Tables(0).Rows
                         lstMaterials.Add(New cls_VALLATRO_BatchCardMaterial With {.ProductID = CLng(dtrMaterial("ProductID")), .Quantity = CDbl(dtrMaterial("Quantity")), .UOMID = CLng(dtrMaterial("UOMID"))})

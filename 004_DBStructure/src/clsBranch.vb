@@ -37,7 +37,7 @@ Public Class clsBranch
     End Function
 
     Public Shared Function GetBranch(ByVal lBranchID As Long, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars) As cls_Branch
-        Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_Branch(typConnection, " WHERE [ID] = " & lBranchID))
+        Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_Branch(typConnection, " WHERE [ID] = @ID"), "Table", New Hashtable From {{"@ID", lBranchID}})
         Return Populate_Branch(typConnection, dtsDataset, 0)
     End Function
 
@@ -52,14 +52,14 @@ Public Class clsBranch
 
             Select Case eSearch
                 Case AdvancedTextBox.eSearchField.SearchedByID
-                    sSQL = GetSQL_Branch(typConnection, " WHERE [ID] = " & lID)
+                    sSQL = GetSQL_Branch(typConnection, " WHERE [ID] = @ID")
                 Case AdvancedTextBox.eSearchField.SearchedByCode
-                    sSQL = GetSQL_Branch(typConnection, " WHERE [Code] = " & typConnection.dbcConnector.Str2SQL(sCode))
+                    sSQL = GetSQL_Branch(typConnection, " WHERE [Code] = @Code")
                 Case Else
-                    sSQL = GetSQL_Branch(typConnection, " WHERE [Name] = " & typConnection.dbcConnector.Str2SQL(sDescription))
+                    sSQL = GetSQL_Branch(typConnection, " WHERE [Name] = @Name")
             End Select
 
-            dsData = typConnection.dbcConnector.GetDataSet(sSQL)
+            dsData = typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@ID", lID}, {"@Code", sCode}, {"@Name", sDescription}})
 
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dsData)
                 Case TrueFalseErrorType._Error

@@ -186,7 +186,7 @@ Partial Public Class clsConsignment : Implements iGetDetails
         Return typConnection.dbcConnector.ExecSQL("DELETE FROM TMS_ConsignmentExtraCharges WHERE ConsignmentID = @ConsignmentID AND ChargeID = @ChargeID", htParameters)
       End If
 
-      Dim dtsExisting As DataSet = typConnection.dbcConnector.GetDataSet("SELECT ID FROM TMS_ConsignmentExtraCharges WHERE ConsignmentID = " & lConsignmentID & " AND ChargeID = " & typCharge.ID)
+      Dim dtsExisting As DataSet = typConnection.dbcConnector.GetDataSet("SELECT ID FROM TMS_ConsignmentExtraCharges WHERE ConsignmentID = @ConsignmentID AND ChargeID = @ChargeID", "Table", htParameters)
       Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsExisting)
         Case TrueFalseErrorType.False
           Return True
@@ -424,7 +424,7 @@ Partial Public Class clsConsignment : Implements iGetDetails
   Public Shared Sub SetConsignmentPreDeliveryFlag(ByVal typConsignment As cls_TMS_Consignment, ByVal typConnection As IConnectionVars)
     Try
       If typConsignment.ReceiverID <= 0 Then Return
-      Dim dtsReceiver As DataSet = typConnection.dbcConnector.GetDataSet("SELECT PreDeliveryConfirmation FROM SenderReceiver WHERE ID = " & typConsignment.ReceiverID)
+      Dim dtsReceiver As DataSet = typConnection.dbcConnector.GetDataSet("SELECT PreDeliveryConfirmation FROM SenderReceiver WHERE ID = @ID", "Table", New Hashtable From {{"@ID", typConsignment.ReceiverID}})
       If typConnection.dbcConnector.DatasetIsEmpty(dtsReceiver) = TrueFalseErrorType.False AndAlso Val(dtsReceiver.Tables(0).Rows(0)(0).ToString) = YesNoType.Yes Then
         typConsignment.RequiresPreDelivery = YesNoType.Yes
       End If
@@ -440,8 +440,8 @@ Partial Public Class clsConsignment : Implements iGetDetails
   Public Shared Function GetOutstandingConsignDeliveryRecords(ByVal lConsignmentID As Long, ByVal typConnection As IConnectionVars) As List(Of Long)
     Dim lstIDs As New List(Of Long)
     Try
-      Dim dtsRecords As DataSet = typConnection.dbcConnector.GetDataSet("SELECT ID FROM TMS_ConsignmentPlanning WHERE ConsignmentID = " & lConsignmentID &
-                                                                       " AND InActualFlag = 0 AND OutActualFlag = 0 AND OutProposedFlag = 0")
+      Dim dtsRecords As DataSet = typConnection.dbcConnector.GetDataSet("SELECT ID FROM TMS_ConsignmentPlanning WHERE ConsignmentID = @ConsignmentID" &
+                                                                       " AND InActualFlag = 0 AND OutActualFlag = 0 AND OutProposedFlag = 0", "Table", New Hashtable From {{"@ConsignmentID", lConsignmentID}})
       Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsRecords)
         Case TrueFalseErrorType.False
           For Each drwRecord As DataRow In dtsRecords.Tables(0).Rows
@@ -466,7 +466,7 @@ Partial Public Class clsConsignment : Implements iGetDetails
   ''' </summary>
   Public Shared Function CreatePrintRequestForEDIConsignment(ByVal lConsignmentID As Long, ByVal typConnection As IConnectionVars, ByVal bWithinTxn As Boolean) As Boolean
     Try
-      Dim dtsConsignment As DataSet = typConnection.dbcConnector.GetDataSet("SELECT ConsignImported FROM TMS_Consignment WHERE ID = " & lConsignmentID)
+      Dim dtsConsignment As DataSet = typConnection.dbcConnector.GetDataSet("SELECT ConsignImported FROM TMS_Consignment WHERE ID = @ID", "Table", New Hashtable From {{"@ID", lConsignmentID}})
       If typConnection.dbcConnector.DatasetIsEmpty(dtsConsignment) <> TrueFalseErrorType.False OrElse Val(dtsConsignment.Tables(0).Rows(0)(0).ToString) = 0 Then Return True
       Dim typPrintRequest As New cls_PrintRequest With {.DocumentType = EnumPrintRequestDocumentType.Consignment, .DocumentID = lConsignmentID, .UserID = typConnection.chlHandler.UserID}
       If bWithinTxn Then Return typConnection.dbcConnector.ExecTransaction(clsPrintRequest.GetSQL_Insert_PrintRequest(typPrintRequest, typConnection))

@@ -53,7 +53,7 @@ Public Class clsCustomerOrderLine
     ''' </summary>
     Public Shared Function GetCustomerLines(ByVal typCustomerOrder As cls_CustomerOrder, ByVal typConnection As IConnectionVars, Optional ByVal bIncludeProductImage As Boolean = True) As DataSet
         Try
-            Return typConnection.dbcConnector.GetDataSet(GetSQL_CustomerOrderLine(typConnection, " WHERE [CustomerOrderID] = " & typCustomerOrder.ID & " ORDER BY [ID] ", bIncludeProductImage))
+            Return typConnection.dbcConnector.GetDataSet(GetSQL_CustomerOrderLine(typConnection, " WHERE [CustomerOrderID] = @CustomerOrderID ORDER BY [ID] ", bIncludeProductImage), "Table", New Hashtable From {{"@CustomerOrderID", typCustomerOrder.ID}})
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try

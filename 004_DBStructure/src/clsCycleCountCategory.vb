@@ -12,7 +12,7 @@ Public Class clsCycleCountCategory
     Public Shared Function GetWMS_CycleCountCategory(ByVal lCategoryID As Long, ByVal typConnection As IConnectionVars) As cls_WMS_CycleCountCategory
         Dim typCategory As New cls_WMS_CycleCountCategory
         Try
-            Dim dtsCategory As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [MinCounts] FROM [WMS_CycleCountCategory] WHERE [ID] = " & lCategoryID)
+            Dim dtsCategory As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [MinCounts] FROM [WMS_CycleCountCategory] WHERE [ID] = @ID", "Table", New Hashtable From {{"@ID", lCategoryID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsCategory)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

@@ -15,7 +15,7 @@ Public Class clsFMS_CreditorInvoiceExportHeader
     Public Shared Function GetFMS_CreditorInvoiceExportHeader(ByVal lExportHeaderID As Long, ByVal typConnection As IConnectionVars) As cls_FMS_CreditorInvoiceExportHeader
         Dim typHeader As New cls_FMS_CreditorInvoiceExportHeader
         Try
-            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT * FROM [FMS_CreditorInvoiceExportHeader] WHERE [ID] = " & lExportHeaderID)
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT * FROM [FMS_CreditorInvoiceExportHeader] WHERE [ID] = @ID", "Table", New Hashtable From {{"@ID", lExportHeaderID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

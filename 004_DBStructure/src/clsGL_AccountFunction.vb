@@ -14,7 +14,7 @@ Public Class clsGL_AccountFunction
     Public Shared Function GetFMS_GL_Account(ByVal lGLAccountID As Long, ByVal typConnection As IConnectionVars) As cls_FMS_GL_Account
         Dim typAccount As New cls_FMS_GL_Account
         Try
-            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [ID], ISNULL([AccountID],0) AS [AccountID], [GL_AccountNo] FROM [FMS_GL_Account] WHERE [ID] = " & lGLAccountID)
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [ID], ISNULL([AccountID],0) AS [AccountID], [GL_AccountNo] FROM [FMS_GL_Account] WHERE [ID] = @ID", "Table", New Hashtable From {{"@ID", lGLAccountID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

@@ -41,15 +41,15 @@ Public Class clsGL_Calendar
 
     ''' <summary>
     ''' The periods that sCondition (" WHERE ...", appended as is) selects, by start date; a
-    ''' lYearID above 0 keeps that year's only.
+    ''' lYearID above 0 keeps that year's only. htParameters holds the values sCondition names.
     ''' </summary>
-    Public Shared Function GetFMS_GL_Calendars(ByVal sCondition As String, ByVal typConnection As IConnectionVars, Optional ByVal lYearID As Long = -1) As List(Of cls_FMS_GL_Calendar)
+    Public Shared Function GetFMS_GL_Calendars(ByVal sCondition As String, ByVal typConnection As IConnectionVars, Optional ByVal lYearID As Long = -1, Optional ByVal htParameters As Hashtable = Nothing) As List(Of cls_FMS_GL_Calendar)
         Dim dtsDataset As DataSet
         GetFMS_GL_Calendars = New List(Of cls_FMS_GL_Calendar)
         Try
             Dim sSQL As String = GetSQL_FMS_GL_Calendar(sCondition, typConnection)
-            If lYearID > 0 Then sSQL = " SELECT * FROM (" & sSQL & ") AS [Cal] WHERE [YearID] = " & lYearID
-            dtsDataset = typConnection.dbcConnector.GetDataSet(sSQL & " ORDER BY [PeriodStartDate] ")
+            If lYearID > 0 Then sSQL = " SELECT * FROM (" & sSQL & ") AS [Cal] WHERE [YearID] = @YearID"
+            dtsDataset = typConnection.dbcConnector.GetDataSet(sSQL & " ORDER BY [PeriodStartDate] ", "Table", New Hashtable(If(htParameters, New Hashtable)) From {{"@YearID", lYearID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
@@ -66,14 +66,14 @@ Public Class clsGL_Calendar
     ''' <summary>
     ''' The first period that sCondition selects, or an empty one.
     ''' </summary>
-    Public Shared Function GetFMS_GL_Calendar(ByVal sCondition As String, ByVal typConnection As IConnectionVars) As cls_FMS_GL_Calendar
-        Dim lstPeriods As List(Of cls_FMS_GL_Calendar) = GetFMS_GL_Calendars(sCondition, typConnection)
+    Public Shared Function GetFMS_GL_Calendar(ByVal sCondition As String, ByVal typConnection As IConnectionVars, Optional ByVal htParameters As Hashtable = Nothing) As cls_FMS_GL_Calendar
+        Dim lstPeriods As List(Of cls_FMS_GL_Calendar) = GetFMS_GL_Calendars(sCondition, typConnection, -1, htParameters)
         If lstPeriods.Count > 0 Then Return lstPeriods(0)
         Return New cls_FMS_GL_Calendar
     End Function
 
     Public Shared Function GetFMS_GL_Calendar(ByVal lGLPeriodID As Long, ByVal typConnection As IConnectionVars) As cls_FMS_GL_Calendar
-        Return GetFMS_GL_Calendar(" WHERE [ID] = " & lGLPeriodID, typConnection)
+        Return GetFMS_GL_Calendar(" WHERE [ID] = @ID", typConnection, New Hashtable From {{"@ID", lGLPeriodID}})
     End Function
 
     ''' <summary>

@@ -10,10 +10,10 @@ Imports LANTAVIA.Interfaces
 ''' </summary>
 Public Class clsMELNEREX_Report
 
-    Private Shared Function GetReports(ByVal sWhere As String, ByVal bLite As Boolean, ByVal typConnection As IConnectionVars) As List(Of cls_MELNEREX_Report)
+    Private Shared Function GetReports(ByVal sWhere As String, ByVal bLite As Boolean, ByVal typConnection As IConnectionVars, Optional ByVal htParameters As Hashtable = Nothing) As List(Of cls_MELNEREX_Report)
         Dim lstReports As New List(Of cls_MELNEREX_Report)
         Try
-            Dim dtsData As DataSet = typConnection.dbcConnector.GetDataSet("SELECT * FROM [MELNEREX_Report] " & sWhere)
+            Dim dtsData As DataSet = typConnection.dbcConnector.GetDataSet("SELECT * FROM [MELNEREX_Report] " & sWhere, "Table", htParameters)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsData)
                 Case TrueFalseErrorType._Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
@@ -35,7 +35,7 @@ Public Class clsMELNEREX_Report
     End Function
 
     Private Shared Sub LoadDetail(ByVal typReport As cls_MELNEREX_Report, ByVal typConnection As IConnectionVars)
-        Dim dtsCriteria As DataSet = typConnection.dbcConnector.GetDataSet("SELECT * FROM [MELNEREX_Report_Criteria] WHERE [MELNEREXReportID] = " & typReport.ID & " ORDER BY [ID]")
+        Dim dtsCriteria As DataSet = typConnection.dbcConnector.GetDataSet("SELECT * FROM [MELNEREX_Report_Criteria] WHERE [MELNEREXReportID] = @MELNEREXReportID ORDER BY [ID]", "Table", New Hashtable From {{"@MELNEREXReportID", typReport.ID}})
         If typConnection.dbcConnector.DatasetIsEmpty(dtsCriteria) = TrueFalseErrorType._False Then
             For Each drwCriteria As DataRow In dtsCriteria.Tables(0).Rows
                 Dim typCriteria As New cls_MELNEREX_Report_Criteria(typConnection)
@@ -43,7 +43,7 @@ Public Class clsMELNEREX_Report
                 typReport.ReportCriteria.Add(typCriteria)
             Next
         End If
-        Dim dtsColumns As DataSet = typConnection.dbcConnector.GetDataSet("SELECT * FROM [MELNEREX_Report_Column] WHERE [MELNEREXReportID] = " & typReport.ID & " ORDER BY [AbsoluteIndex], [ID]")
+        Dim dtsColumns As DataSet = typConnection.dbcConnector.GetDataSet("SELECT * FROM [MELNEREX_Report_Column] WHERE [MELNEREXReportID] = @MELNEREXReportID ORDER BY [AbsoluteIndex], [ID]", "Table", New Hashtable From {{"@MELNEREXReportID", typReport.ID}})
         If typConnection.dbcConnector.DatasetIsEmpty(dtsColumns) = TrueFalseErrorType._False Then
             For Each drwColumn As DataRow In dtsColumns.Tables(0).Rows
                 Dim typColumn As New cls_MELNEREX_Report_Column
@@ -58,7 +58,7 @@ Public Class clsMELNEREX_Report
 
     ''' <summary>The report fully loaded; a new report (ID 0) when none is found.</summary>
     Public Shared Function GetMELNEREXReport(ByVal lID As Long, ByVal typConnection As IConnectionVars) As cls_MELNEREX_Report
-        Dim lstReports As List(Of cls_MELNEREX_Report) = GetReports(" WHERE [ID] = " & lID, False, typConnection)
+        Dim lstReports As List(Of cls_MELNEREX_Report) = GetReports(" WHERE [ID] = @ID", False, typConnection, New Hashtable From {{"@ID", lID}})
         If lstReports.Count > 0 Then Return lstReports(0)
         Return New cls_MELNEREX_Report(typConnection)
     End Function

@@ -49,7 +49,7 @@ Public Class clsMFGJobProcess
 
     Public Shared Function GetMFGJobProcess(ByVal typConnection As IConnectionVars, ByVal lJobProcessID As Long) As cls_MFG_BOMProcess
         Try
-            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT * FROM [MFG_JobProcess] WHERE [ID] = " & lJobProcessID)
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT * FROM [MFG_JobProcess] WHERE [ID] = @ID", "Table", New Hashtable From {{"@ID", lJobProcessID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
@@ -81,12 +81,12 @@ Public Class clsMFGJobProcess
     ''' </summary>
     Public Function UpdateMFG_JobProcessBinID(ByVal lJobID As Long, ByVal typConnection As IConnectionVars, ByVal lJobProcessID As Long, ByVal lProductID As Long, ByVal lExpectedBinID As Long, ByVal decExpectedQtyToPick As Decimal) As Boolean
         Try
-            Dim sSQL As String = " UPDATE [MFG_JobProcess] SET [ExpectedBinID] = " & lExpectedBinID
-            sSQL &= ", [ExpectedQtyToPick] = " & decExpectedQtyToPick.ToString(Globalization.CultureInfo.InvariantCulture)
-            sSQL &= " WHERE [JobID] = " & lJobID
-            If lJobProcessID > 0 Then sSQL &= " AND [ID] = " & lJobProcessID
-            If lProductID > 0 Then sSQL &= " AND [ProductID] = " & lProductID
-            Return typConnection.dbcConnector.ExecTransaction(sSQL)
+            Dim sSQL As String = " UPDATE [MFG_JobProcess] SET [ExpectedBinID] = @ExpectedBinID"
+            sSQL &= ", [ExpectedQtyToPick] = @ExpectedQtyToPick"
+            sSQL &= " WHERE [JobID] = @JobID"
+            If lJobProcessID > 0 Then sSQL &= " AND [ID] = @ID"
+            If lProductID > 0 Then sSQL &= " AND [ProductID] = @ProductID"
+            Return typConnection.dbcConnector.ExecTransaction(sSQL, New Hashtable From {{"@ExpectedBinID", lExpectedBinID}, {"@ExpectedQtyToPick", decExpectedQtyToPick}, {"@JobID", lJobID}, {"@ID", lJobProcessID}, {"@ProductID", lProductID}})
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try

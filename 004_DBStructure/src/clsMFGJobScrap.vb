@@ -30,7 +30,7 @@ Public Class clsMFGJobScrap
         Dim lstLines As New List(Of cls_MFG_JobScrap)
         Try
             Dim dtsDataset As DataSet = _typConnection.dbcConnector.GetDataSet(" SELECT [MFG_JobScrap].*, ISNULL([Product].[SOH_UOMID],0) AS [_UOMID], ISNULL([Product].[NonInventoryItem],0) AS [_NonInventoryItem] " &
-                                                                               " FROM [MFG_JobScrap] LEFT JOIN [Product] ON [Product].[ID] = [MFG_JobScrap].[ProductID] WHERE [MFG_JobScrap].[JobID] = " & typMFGJob.ID & " ORDER BY [MFG_JobScrap].[ID] ")
+                                                                               " FROM [MFG_JobScrap] LEFT JOIN [Product] ON [Product].[ID] = [MFG_JobScrap].[ProductID] WHERE [MFG_JobScrap].[JobID] = @JobID ORDER BY [MFG_JobScrap].[ID] ", "Table", New Hashtable From {{"@JobID", typMFGJob.ID}})
             Select Case _typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType.Error
                     _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, _typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

@@ -20,12 +20,12 @@ Public Class clsPricingQuantityBreak
     End Function
 
     ''' <summary>
-    ''' The breaks that sWhere (" WHERE ...") selects, in QtyFrom order.
+    ''' The breaks that sWhere (" WHERE ...", its values in htParameters) selects, in QtyFrom order.
     ''' </summary>
-    Public Shared Function GetPricingQuantityBreaks(ByVal sWhere As String, ByVal typConnection As IConnectionVars) As cls_PricingQuantityBreak()
+    Public Shared Function GetPricingQuantityBreaks(ByVal sWhere As String, ByVal typConnection As IConnectionVars, Optional ByVal htParameters As Hashtable = Nothing) As cls_PricingQuantityBreak()
         Dim lstReturn As New List(Of cls_PricingQuantityBreak)
         Try
-            Dim dtsBreaks As DataSet = typConnection.dbcConnector.GetDataSet(SQL_SELECT & sWhere & " ORDER BY [QtyFrom] ")
+            Dim dtsBreaks As DataSet = typConnection.dbcConnector.GetDataSet(SQL_SELECT & sWhere & " ORDER BY [QtyFrom] ", "Table", htParameters)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsBreaks)
                 Case TrueFalseErrorType.None
                     For Each drRow As DataRow In dtsBreaks.Tables(0).Rows
@@ -50,7 +50,7 @@ Public Class clsPricingQuantityBreak
     End Function
 
     Public Shared Function GetPricingQuantityBreak_ByPricingEffectiveID(ByVal lPricingEffectiveDateID As Long, ByVal typConnection As IConnectionVars) As cls_PricingQuantityBreak()
-        Return GetPricingQuantityBreaks(" WHERE [PricingEffectiveDateID] = " & lPricingEffectiveDateID, typConnection)
+        Return GetPricingQuantityBreaks(" WHERE [PricingEffectiveDateID] = @PricingEffectiveDateID", typConnection, New Hashtable From {{"@PricingEffectiveDateID", lPricingEffectiveDateID}})
     End Function
 
     ''' <summary>

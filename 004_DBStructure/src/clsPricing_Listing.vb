@@ -11,24 +11,25 @@ Public Class clsPricing_Listing
     ''' The condition on header alias sAlias (joined to its PRICING_CODE parameter as PC) that it
     ''' is (lCustomerID > 0) or is not (0) priced for the customer: a slot of the code holds the
     ''' customer table lCustomerTableID (slots 1 to 9 in NumField1 to NumField9, 10 to 12 in
-    ''' NumField11 to NumField13) and the header holds the customer in that slot.
+    ''' NumField11 to NumField13) and the header holds the customer in that slot. The values are
+    ''' the parameters @CustomerTableID and @CustomerID.
     ''' </summary>
     Private Shared Function GetSQL_CustomerCondition(ByVal sAlias As String, ByVal lCustomerTableID As Long, ByVal lCustomerID As Long) As String
         Dim aNumFields() As Integer = {1, 2, 3, 4, 5, 6, 7, 8, 9, 11, 12, 13}
         Dim lstConditions As New List(Of String)
         For i As Integer = 1 To 12
             If lCustomerID > 0 Then
-                lstConditions.Add("(PC.NumField" & aNumFields(i - 1) & " = " & lCustomerTableID & " AND " & sAlias & ".PricingTableID_" & i & " = " & lCustomerID & ")")
+                lstConditions.Add("(PC.NumField" & aNumFields(i - 1) & " = @CustomerTableID AND " & sAlias & ".PricingTableID_" & i & " = @CustomerID)")
             Else
-                lstConditions.Add("(PC.NumField" & aNumFields(i - 1) & " = " & lCustomerTableID & " AND " & sAlias & ".PricingTableID_" & i & " <> 0)")
+                lstConditions.Add("(PC.NumField" & aNumFields(i - 1) & " = @CustomerTableID AND " & sAlias & ".PricingTableID_" & i & " <> 0)")
             End If
         Next
         If lCustomerID > 0 Then Return " (" & String.Join(" OR ", lstConditions) & ") "
         Return " NOT (" & String.Join(" OR ", lstConditions) & ") "
     End Function
 
-    Private Shared Function GetDataView(ByVal sSQL As String, ByVal typConnection As IConnectionVars) As DataView
-        Dim dtsData As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+    Private Shared Function GetDataView(ByVal sSQL As String, ByVal typConnection As IConnectionVars, ByVal htParameters As Hashtable) As DataView
+        Dim dtsData As DataSet = typConnection.dbcConnector.GetDataSet(sSQL, "Table", htParameters)
         If typConnection.dbcConnector.DatasetIsEmpty(dtsData) = TrueFalseErrorType.ErrorEncountered Then
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
             Return Nothing
@@ -44,10 +45,10 @@ Public Class clsPricing_Listing
         Try
             Dim sSQL As String = " SELECT DISTINCT PC.ID AS PricingCodeID, PC.Code, PC.Description " &
                                  " FROM [PricingHeader] PH INNER JOIN [Param] PC ON PC.ID = PH.PricingCodeID " &
-                                 " WHERE PH.PricingTypeID = " & CInt(ePricingType) &
+                                 " WHERE PH.PricingTypeID = @PricingTypeID" &
                                  " AND " & GetSQL_CustomerCondition("PH", lCustomerTableID, lCustomerID) &
                                  " ORDER BY PC.Code "
-            grdGrid.DataSource = GetDataView(sSQL, typConnection)
+            grdGrid.DataSource = GetDataView(sSQL, typConnection, New Hashtable From {{"@PricingTypeID", CInt(ePricingType)}, {"@CustomerTableID", lCustomerTableID}, {"@CustomerID", lCustomerID}})
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try
@@ -72,18 +73,21 @@ Public Class clsPricing_Listing
     ''' </summary>
     Public Shared Sub SetGrid_EffectiveDate(ByVal bActiveOnly As Boolean, ByVal grdGrid As XtraDBGrid, ByVal typPricingHeader As cls_PricingHeader, ByVal typConnection As IConnectionVars)
         Try
-            Dim sbWhere As New System.Text.StringBuilder(" WHERE _PH_.PricingCodeID = " & typPricingHeader.PricingCodeID)
+            Dim sbWhere As New System.Text.StringBuilder(" WHERE _PH_.PricingCodeID = @PricingCodeID")
+            Dim htParameters As New Hashtable From {{"@PricingCodeID", typPricingHeader.PricingCodeID}}
             With typPricingHeader
                 Dim aTypes() As Long = { .PricingTableTypeID_1, .PricingTableTypeID_2, .PricingTableTypeID_3, .PricingTableTypeID_4, .PricingTableTypeID_5, .PricingTableTypeID_6,
                                          .PricingTableTypeID_7, .PricingTableTypeID_8, .PricingTableTypeID_9, .PricingTableTypeID_10, .PricingTableTypeID_11, .PricingTableTypeID_12}
                 Dim aIDs() As Long = { .PricingTableID_1, .PricingTableID_2, .PricingTableID_3, .PricingTableID_4, .PricingTableID_5, .PricingTableID_6,
                                        .PricingTableID_7, .PricingTableID_8, .PricingTableID_9, .PricingTableID_10, .PricingTableID_11, .PricingTableID_12}
                 For i As Integer = 1 To 12
-                    sbWhere.Append(" AND _PH_.PricingTableTypeID_" & i & " = " & aTypes(i - 1) & " AND _PH_.PricingTableID_" & i & " = " & aIDs(i - 1))
+                    sbWhere.Append(" AND _PH_.PricingTableTypeID_" & i & " = @PricingTableTypeID_" & i & " AND _PH_.PricingTableID_" & i & " = @PricingTableID_" & i)
+                    htParameters.Add("@PricingTableTypeID_" & i, aTypes(i - 1))
+                    htParameters.Add("@PricingTableID_" & i, aIDs(i - 1))
                 Next
             End With
             If bActiveOnly Then sbWhere.Append(" AND PED.Active = " & CInt(YesNoType.Yes))
-            grdGrid.DataSource = GetDataView(GetSQL_EffectiveDateListing(sbWhere.ToString, typConnection) & " ORDER BY PED.EffectiveDate DESC ", typConnection)
+            grdGrid.DataSource = GetDataView(GetSQL_EffectiveDateListing(sbWhere.ToString, typConnection) & " ORDER BY PED.EffectiveDate DESC ", typConnection, htParameters)
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try
@@ -96,9 +100,10 @@ Public Class clsPricing_Listing
     Public Shared Sub SetGrid_EffectiveDate(ByVal bActiveOnly As Boolean, ByVal grdGrid As XtraDBGrid, ByVal lCustomerTableID As Long, ByVal lCustomerID As Long, ByVal lPricingCodeID As Long,
                                             ByVal typConnection As IConnectionVars, Optional ByVal lMaxRows As Long = -1)
         Try
-            Dim sWhere As String = " WHERE _PH_.PricingCodeID = " & lPricingCodeID & " AND " & GetSQL_CustomerCondition("_PH_", lCustomerTableID, lCustomerID)
+            Dim sWhere As String = " WHERE _PH_.PricingCodeID = @PricingCodeID AND " & GetSQL_CustomerCondition("_PH_", lCustomerTableID, lCustomerID)
             If bActiveOnly Then sWhere &= " AND PED.Active = " & CInt(YesNoType.Yes)
-            Dim dtvData As DataView = GetDataView(GetSQL_EffectiveDateListing(sWhere, typConnection) & " ORDER BY PED.EffectiveDate DESC ", typConnection)
+            Dim dtvData As DataView = GetDataView(GetSQL_EffectiveDateListing(sWhere, typConnection) & " ORDER BY PED.EffectiveDate DESC ", typConnection,
+                                                  New Hashtable From {{"@PricingCodeID", lPricingCodeID}, {"@CustomerTableID", lCustomerTableID}, {"@CustomerID", lCustomerID}})
             If dtvData IsNot Nothing AndAlso lMaxRows > 0 Then
                 Do While dtvData.Table.Rows.Count > lMaxRows
                     dtvData.Table.Rows.RemoveAt(dtvData.Table.Rows.Count - 1)
@@ -116,7 +121,7 @@ Public Class clsPricing_Listing
     Public Shared Sub SetGrid_QtyBreak(ByVal grdGrid As XtraDBGrid, ByVal lEffectiveDateID As Long, ByVal typConnection As IConnectionVars)
         Try
             grdGrid.DataSource = GetDataView(" SELECT [QtyFrom], [QtyTo], [FixedValue], [ValuePerUnit], [PricingEffectiveDateID], [ID] FROM [PricingQuantityBreak] " &
-                                             " WHERE [PricingEffectiveDateID] = " & lEffectiveDateID & " ORDER BY [QtyFrom] ", typConnection)
+                                             " WHERE [PricingEffectiveDateID] = @PricingEffectiveDateID ORDER BY [QtyFrom] ", typConnection, New Hashtable From {{"@PricingEffectiveDateID", lEffectiveDateID}})
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try
