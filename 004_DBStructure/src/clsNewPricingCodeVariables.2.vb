@@ -355,7 +355,11 @@ Partial Public Class clsNewPricingCodeVariables
                 If lChargeID > 0 AndAlso Not lstChargeIDs.Contains(lChargeID) Then lstChargeIDs.Add(lChargeID)
             Next
             If lstChargeIDs.Count = 0 Then Return lstReturn
-            Dim dtsCodes As DataSet = _typConnection.dbcConnector.GetDataSet("SELECT DISTINCT [PricingCodePID] FROM [ExtraCharge] WHERE [Active] = 1 AND [PricingCodePID] > 0 AND [ID] IN (" & String.Join(", ", lstChargeIDs) & ")")
+            Dim htParameters As New Hashtable
+            For i As Integer = 0 To lstChargeIDs.Count - 1
+                htParameters.Add("@ID" & i, lstChargeIDs(i))
+            Next
+            Dim dtsCodes As DataSet = _typConnection.dbcConnector.GetDataSet("SELECT DISTINCT [PricingCodePID] FROM [ExtraCharge] WHERE [Active] = 1 AND [PricingCodePID] > 0 AND [ID] IN (" & String.Join(", ", htParameters.Keys.Cast(Of String)) & ")", "Table", htParameters)
             If _typConnection.dbcConnector.DatasetIsEmpty(dtsCodes) = TrueFalseErrorType.False Then
                 For Each drRow As DataRow In dtsCodes.Tables(0).Rows
                     lstReturn.Add(CLng(drRow("PricingCodePID")))

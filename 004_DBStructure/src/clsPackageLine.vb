@@ -36,7 +36,7 @@ Public Class clsPackageLine
     Public Shared Function GetPackageLines(ByVal lPackageID As Long, ByVal typConnection As IConnectionVars) As List(Of cls_WMS_PackageLine)
         Dim lstLines As New List(Of cls_WMS_PackageLine)
         Try
-            Dim dtsLines As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_WMS_PackageLine(typConnection, " WHERE [PackageID] = " & lPackageID & " ORDER BY [ID] "))
+            Dim dtsLines As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_WMS_PackageLine(typConnection, " WHERE [PackageID] = @PackageID ORDER BY [ID] "), "Table", New Hashtable From {{"@PackageID", lPackageID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsLines)
                 Case TrueFalseErrorType._Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

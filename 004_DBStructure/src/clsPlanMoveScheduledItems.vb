@@ -45,8 +45,12 @@ Public Class clsPlanMoveScheduledItems
         Public Function MoveAllBatches(ByVal typConnection As IConnectionVars, ByVal bRemovePlans As Boolean) As Boolean
             Try
                 If bRemovePlans AndAlso _lstPlanIDs.Count > 0 Then
-                    Dim sSQL As String = clsBatchCardPlan.GetSQL_Delete_VALLATRO_BatchCardPlan(" [ID] IN (" & String.Join(", ", _lstPlanIDs) & ") ", typConnection)
-                    If Not typConnection.dbcConnector.ExecTransaction(sSQL) Then
+                    Dim htParameters As New Hashtable
+                    For i As Integer = 0 To _lstPlanIDs.Count - 1
+                        htParameters.Add("@ID" & i, _lstPlanIDs(i))
+                    Next
+                    Dim sSQL As String = clsBatchCardPlan.GetSQL_Delete_VALLATRO_BatchCardPlan(" [ID] IN (" & String.Join(", ", htParameters.Keys.Cast(Of String)) & ") ", typConnection)
+                    If Not typConnection.dbcConnector.ExecTransaction(sSQL, htParameters) Then
                         typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                         Return False
                     End If

@@ -14,13 +14,14 @@ Public Class clsPostcodeToDeliveryArea
         Dim typArea As New cls_PostCodeToDeliveryArea
         Try
             Dim sSQL As String = "SELECT P.*, ISNULL((SELECT TOP 1 C.[PickupDeliveryAreaID] FROM [PostCodeToDeliveryAreaCustomer] AS C WHERE C.[PostCodeToDeliveryAreaID] = P.[ID]" &
-                                 " AND ((C.[CustomerID] = " & lCustomerID & " AND C.[CustomerID] <> 0) OR (C.[CustomerGroupID] = " & lCustomerGroupID & " AND C.[CustomerGroupID] <> 0))" &
+                                 " AND ((C.[CustomerID] = @CustomerID AND C.[CustomerID] <> 0) OR (C.[CustomerGroupID] = @CustomerGroupID AND C.[CustomerGroupID] <> 0))" &
                                  " ORDER BY C.[CustomerID] DESC), 0) AS [CustomerAreaID]" &
                                  " FROM [PostCodeToDeliveryArea] AS P WHERE P.[Active] = 1" &
-                                 " AND P.[Suburb] = " & typConnection.dbcConnector.Str2SQL(If(sSuburb, "").Trim) &
-                                 " AND P.[PostCode] = " & typConnection.dbcConnector.Str2SQL(If(sPostcode, "").Trim) &
+                                 " AND P.[Suburb] = @Suburb" &
+                                 " AND P.[PostCode] = @PostCode" &
                                  " ORDER BY P.[ID]"
-            Dim dtsAreas As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+            Dim dtsAreas As DataSet = typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@CustomerID", lCustomerID}, {"@CustomerGroupID", lCustomerGroupID},
+                                                                                                       {"@Suburb", If(sSuburb, "").Trim}, {"@PostCode", If(sPostcode, "").Trim}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsAreas)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

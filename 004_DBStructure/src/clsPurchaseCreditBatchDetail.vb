@@ -18,9 +18,9 @@ Public Class clsPurchaseCreditBatchDetail
                                  " FROM [PurchaseCreditBatchDetail] " &
                                  " LEFT JOIN [Param] AS [GradeParam] ON [GradeParam].[ID] = [PurchaseCreditBatchDetail].[GradeID] " &
                                  " LEFT JOIN [WMS_BinLocation] ON [WMS_BinLocation].[ID] = [PurchaseCreditBatchDetail].[BinLocationID] " &
-                                 " WHERE [PurchaseCreditBatchDetail].[PurchaseCreditID] = " & lPurchaseCreditID &
+                                 " WHERE [PurchaseCreditBatchDetail].[PurchaseCreditID] = @PurchaseCreditID" &
                                  " ORDER BY [PurchaseCreditBatchDetail].[PurchaseCreditLineID], [PurchaseCreditBatchDetail].[ID] "
-            Dim dtsBatches As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+            Dim dtsBatches As DataSet = typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@PurchaseCreditID", lPurchaseCreditID}})
             If typConnection.dbcConnector.DatasetIsEmpty(dtsBatches) = TrueFalseErrorType._Error Then
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 Return Nothing

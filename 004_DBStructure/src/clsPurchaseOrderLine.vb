@@ -32,9 +32,9 @@ Public Class clsPurchaseOrderLine
     ''' </summary>
     Public Shared Function GetPurchaseOrderLines(ByVal lPurchaseOrderID As Long, ByVal bIsSundryOrder As Boolean, ByVal typConnection As IConnectionVars, Optional ByVal sGridName As String = "") As DataView
         Try
-            Dim sCondition As String = " WHERE [PurchaseOrderID] = " & lPurchaseOrderID
+            Dim sCondition As String = " WHERE [PurchaseOrderID] = @PurchaseOrderID"
             If Not bIsSundryOrder Then sCondition &= " AND [ProductID] > 0 "
-            Dim dtsLines As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_PurchaseOrderLine(typConnection, sCondition & " ORDER BY [ID] "))
+            Dim dtsLines As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_PurchaseOrderLine(typConnection, sCondition & " ORDER BY [ID] "), "Table", New Hashtable From {{"@PurchaseOrderID", lPurchaseOrderID}})
             If typConnection.dbcConnector.DatasetIsEmpty(dtsLines) = TrueFalseErrorType._Error Then
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 Return Nothing
@@ -67,7 +67,7 @@ Public Class clsPurchaseOrderLine
     Public Shared Function GetPurchaseOrderLine(ByVal lPurchaseOrderLineID As Long, ByVal bIncludeBatchDetails As Boolean, ByVal typConnection As IConnectionVars) As cls_PurchaseOrderLine
         Dim typLine As New cls_PurchaseOrderLine
         Try
-            Dim dtsLines As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_PurchaseOrderLine(typConnection, " WHERE [ID] = " & lPurchaseOrderLineID))
+            Dim dtsLines As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_PurchaseOrderLine(typConnection, " WHERE [ID] = @ID"), "Table", New Hashtable From {{"@ID", lPurchaseOrderLineID}})
             If typConnection.dbcConnector.DatasetIsEmpty(dtsLines) <> TrueFalseErrorType._False Then Return typLine
             typLine = Populate_PurchaseOrderLine(New DataView(dtsLines.Tables(0)), typConnection, 0)
             If bIncludeBatchDetails Then
@@ -209,7 +209,7 @@ Public Class clsPurchaseOrderLine
 
     ' The product's stock on hand over all its warehouses now.
     Private Shared Function GetStockOnHand(ByVal lProductID As Long, ByVal typConnection As IConnectionVars) As Decimal
-        Dim dtsSOH As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT ISNULL(SUM([SOHQty]), 0) AS [SOHQty] FROM [WMS_ProdWH] WHERE [ProductID] = " & lProductID)
+        Dim dtsSOH As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT ISNULL(SUM([SOHQty]), 0) AS [SOHQty] FROM [WMS_ProdWH] WHERE [ProductID] = @ProductID", "Table", New Hashtable From {{"@ProductID", lProductID}})
         If typConnection.dbcConnector.DatasetIsEmpty(dtsSOH) <> TrueFalseErrorType._False Then Return 0
         Return CDec(Val(dtsSOH.Tables(0).Rows(0)("SOHQty").ToString))
     End Function
@@ -358,7 +358,7 @@ Public Class clsPurchaseOrderLine
                                                                  ByVal bAllowNegative As Boolean, ByVal bReverse As Boolean) As Boolean
         Try
             If typPurchaseOrder.SalesOrderID <= 0 OrElse typPurchaseOrder.PurchaseOrderLines Is Nothing Then Return True
-            Dim dtsSalesOrder As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [WarehouseID] FROM [SalesOrder] WHERE [ID] = " & typPurchaseOrder.SalesOrderID)
+            Dim dtsSalesOrder As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [WarehouseID] FROM [SalesOrder] WHERE [ID] = @ID", "Table", New Hashtable From {{"@ID", typPurchaseOrder.SalesOrderID}})
             If typConnection.dbcConnector.DatasetIsEmpty(dtsSalesOrder) <> TrueFalseErrorType._False Then Return True
             Dim lSendingWarehouseID As Long = CLng(Val(dtsSalesOrder.Tables(0).Rows(0)("WarehouseID").ToString))
             Dim lstTransactions As New List(Of cls_WMS_StockTransaction)

@@ -50,7 +50,7 @@ Public Class clsPurchaseRequest
     Public Shared Function GetPurchaseRequest(ByVal lPurchaseRequestID As Long, ByVal typConnection As IConnectionVars) As cls_PurchaseRequest
         Dim typPurchaseRequest As New cls_PurchaseRequest
         Try
-            Dim dtsRequest As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT * FROM [PurchaseRequest] WHERE [ID] = " & lPurchaseRequestID)
+            Dim dtsRequest As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT * FROM [PurchaseRequest] WHERE [ID] = @ID", "Table", New Hashtable From {{"@ID", lPurchaseRequestID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsRequest)
                 Case TrueFalseErrorType._Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

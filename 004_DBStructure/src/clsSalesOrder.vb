@@ -538,17 +538,18 @@ Partial Public Class clsSalesOrder
     End Function
 
     Public Shared Function GetSalesOrder(ByVal lSalesOrderID As Long, ByVal typConnection As IConnectionVars, Optional ByVal bHeaderOnly As Boolean = False) As cls_SalesOrder
-        Return GetSalesOrder(" WHERE [ID] = " & lSalesOrderID, typConnection, bHeaderOnly)
+        Return GetSalesOrder(" WHERE [ID] = @ID", typConnection, bHeaderOnly, New Hashtable From {{"@ID", lSalesOrderID}})
     End Function
 
     ''' <summary>
     ''' The first order sSearchClause (with its own WHERE) selects; a blank order when none does.
     ''' Unless bHeaderOnly, its destination address, customer and warehouse state are loaded too.
+    ''' htParameters holds the values sSearchClause names.
     ''' </summary>
-    Public Shared Function GetSalesOrder(ByVal sSearchClause As String, ByVal typConnection As IConnectionVars, Optional ByVal bHeaderOnly As Boolean = False) As cls_SalesOrder
+    Public Shared Function GetSalesOrder(ByVal sSearchClause As String, ByVal typConnection As IConnectionVars, Optional ByVal bHeaderOnly As Boolean = False, Optional ByVal htParameters As Hashtable = Nothing) As cls_SalesOrder
         Dim typSalesOrder As New cls_SalesOrder
         Try
-            typSalesOrder = Populate_SalesOrder(typConnection.dbcConnector.GetDataSet(GetSQL_SalesOrder(typConnection, sSearchClause)), typConnection, 0)
+            typSalesOrder = Populate_SalesOrder(typConnection.dbcConnector.GetDataSet(GetSQL_SalesOrder(typConnection, sSearchClause), "Table", htParameters), typConnection, 0)
             If Not bHeaderOnly AndAlso typSalesOrder.ID > 0 Then
                 clsAddress.GetAddress(typConnection, typSalesOrder.DestinationAddressID, typSalesOrder.DestinationAddress)
                 PopulateCustomer(typSalesOrder, typConnection)
@@ -573,7 +574,7 @@ Partial Public Class clsSalesOrder
     ''' <summary>The order's LastUpdated (Date.MinValue when there is no such order).</summary>
     Public Shared Function GetSalesOrderLastUpdated(ByVal lSalesOrderID As Long, ByVal typConnection As IConnectionVars) As Date
         Try
-            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet("SELECT LastUpdated FROM SalesOrder WHERE ID = " & lSalesOrderID)
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet("SELECT LastUpdated FROM SalesOrder WHERE ID = @ID", "Table", New Hashtable From {{"@ID", lSalesOrderID}})
             If typConnection.dbcConnector.DatasetIsEmpty(dtsDataset) = TrueFalseErrorType._False AndAlso Not IsDBNull(dtsDataset.Tables(0).Rows(0).Item("LastUpdated")) Then
                 Return CDate(dtsDataset.Tables(0).Rows(0).Item("LastUpdated"))
             End If
@@ -634,25 +635,26 @@ Partial Public Class clsSalesOrder
         "ExternalConsignmentNo", "ExternalID", "CarrierLabelFileName", "IsTransfer", "MaxNumberUsed"}
 
     ''' <summary>
-    ''' The UPDATE of the order's header row (LastUpdated and OrderChangedDate take the time).
+    ''' The UPDATE of the order's header row (LastUpdated and OrderChangedDate take the time); its
+    ''' values go into htParameters.
     ''' </summary>
-    Public Shared Function GetSQL_Update_SalesOrder(ByVal typSalesOrder As cls_SalesOrder, ByVal typConnection As IConnectionVars) As String
+    Public Shared Function GetSQL_Update_SalesOrder(ByVal typSalesOrder As cls_SalesOrder, ByVal htParameters As Hashtable, ByVal typConnection As IConnectionVars) As String
         Dim sSQL As String = ""
         Try
             Dim lstSet As New List(Of String) From {"[LastUpdated] = GETDATE()", "[OrderChangedDate] = GETDATE()"}
             For Each sColumn As String In _sUpdateColumns
                 Dim objValue As Object = CallByName(typSalesOrder, sColumn, CallType.Get)
-                Dim sValue As String
                 If TypeOf objValue Is String OrElse objValue Is Nothing Then
-                    sValue = typConnection.dbcConnector.Str2SQL(If(CStr(objValue), ""))
+                    htParameters("@" & sColumn) = If(CStr(objValue), "")
                 ElseIf TypeOf objValue Is Date Then
-                    sValue = If(CDate(objValue) = Date.MinValue, "NULL", typConnection.dbcConnector.Date2SQL(CDate(objValue)))
+                    htParameters("@" & sColumn) = If(CDate(objValue).Year > 1900, objValue, DBNull.Value)
                 Else
-                    sValue = Str(CDbl(objValue)).Trim
+                    htParameters("@" & sColumn) = CDbl(objValue)
                 End If
-                lstSet.Add("[" & sColumn & "] = " & sValue)
+                lstSet.Add("[" & sColumn & "] = @" & sColumn)
             Next
-            sSQL = " UPDATE [SalesOrder] SET " & String.Join(", ", lstSet) & " WHERE [ID] = " & typSalesOrder.ID
+            htParameters("@ID") = typSalesOrder.ID
+            sSQL = " UPDATE [SalesOrder] SET " & String.Join(", ", lstSet) & " WHERE [ID] = @ID"
         Catch ex As Exception
             sSQL = "EXEC LogCriticalError '" & MethodInfo.GetCurrentMethod().Name & "'"
             typConnection.chlHandler.Err_Handler(MethodInfo.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
@@ -680,7 +682,8 @@ Partial Public Class clsSalesOrder
                 bReturn = (typSalesOrder.DestinationAddressID > -1)
             End If
             typSalesOrder.LastUserID = typConnection.chlHandler.UserID
-            If bReturn Then bReturn = typConnection.dbcConnector.ExecTransaction(GetSQL_Update_SalesOrder(typSalesOrder, typConnection))
+            Dim htParameters As New Hashtable
+            If bReturn Then bReturn = typConnection.dbcConnector.ExecTransaction(GetSQL_Update_SalesOrder(typSalesOrder, htParameters, typConnection), htParameters)
             If bReturn Then bReturn = clsSalesOrderLine.SaveSalesOrderLines(typSalesOrder, typConnection)
             If bReturn Then bReturn = clsSalesOrderExtraCharge.SaveSalesOrderExtraCharges(typSalesOrder, typConnection)
             If bReturn AndAlso typSalesOrder._CreateBackOrder Then bReturn = (CreateBackOrder(typSalesOrder, typConnection) <> "")
@@ -721,19 +724,21 @@ Partial Public Class clsSalesOrder
             bReturn = (typSalesOrder.DestinationAddressID > -1)
             If bReturn Then
                 Dim sSQL As String = "DECLARE @OrderNo as nvarchar(20)" & vbNewLine
+                Dim htParameters As Hashtable = Nothing
                 If bIsBackOrder Then
-                    sSQL &= "SET @OrderNo = " & typConnection.dbcConnector.Str2SQL(typSalesOrder.OrderNo) & vbNewLine
+                    sSQL &= "SET @OrderNo = @BackOrderOrderNo" & vbNewLine
+                    htParameters = New Hashtable From {{"@BackOrderOrderNo", typSalesOrder.OrderNo}}
                 Else
                     typSalesOrder.BackOrderNo = "00"
                     sSQL &= "SET @OrderNo = (" & clsCommonFunctions.GenerateNumber(typConnection, clsAutoNumber.SalesOrder,
                                                                                clsWarehouse.GetOrderNumberPrefix_IfUsed(typSalesOrder.WarehouseID, typConnection), "", False, "", 0, False) & ")" & vbNewLine
                 End If
                 typSalesOrder.LastUserID = typConnection.chlHandler.UserID
-                bReturn = typConnection.dbcConnector.ExecTransaction(sSQL & GetSQL_Insert_SalesOrder(typSalesOrder, typConnection, bDespatch))
+                bReturn = typConnection.dbcConnector.ExecTransaction(sSQL & GetSQL_Insert_SalesOrder(typSalesOrder, typConnection, bDespatch), htParameters)
             End If
             If bReturn Then
                 typSalesOrder.ID = typConnection.dbcConnector.Identity
-                Dim dtsResult As DataSet = typConnection.dbcConnector.GetDataSet("SELECT OrderNo FROM SalesOrder WHERE ID = " & typSalesOrder.ID)
+                Dim dtsResult As DataSet = typConnection.dbcConnector.GetDataSet("SELECT OrderNo FROM SalesOrder WHERE ID = @ID", "Table", New Hashtable From {{"@ID", typSalesOrder.ID}})
                 If typConnection.dbcConnector.DatasetIsEmpty(dtsResult) = TrueFalseErrorType.False Then typSalesOrder.OrderNo = dtsResult.Tables(0).Rows(0).Item("OrderNo").ToString
                 bReturn = clsSalesOrderLine.SaveSalesOrderLines(typSalesOrder, typConnection)
             End If

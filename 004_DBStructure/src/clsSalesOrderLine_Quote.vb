@@ -23,7 +23,7 @@ Public Class clsSalesOrderLine_Quote
     Public Shared Function GetSalesOrderLines(ByVal lSalesOrderID As Long, ByVal typConnection As IConnectionVars) As cls_SalesOrderLine()
         Dim lstLines As New List(Of cls_SalesOrderLine)
         Try
-            Dim dtsLines As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_SalesOrderLine(typConnection, " WHERE [SalesOrderID] = " & lSalesOrderID & " ORDER BY [ID] ", False))
+            Dim dtsLines As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_SalesOrderLine(typConnection, " WHERE [SalesOrderID] = @SalesOrderID ORDER BY [ID] ", False), "Table", New Hashtable From {{"@SalesOrderID", lSalesOrderID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsLines)
                 Case TrueFalseErrorType._Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

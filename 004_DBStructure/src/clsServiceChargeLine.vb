@@ -18,8 +18,8 @@ Public Class clsServiceChargeLine
                                  " FROM [WMS_ServiceChargeLine] " &
                                  " LEFT JOIN [Param] AS [ServiceCode] ON [ServiceCode].[ID] = [WMS_ServiceChargeLine].[ChargeTypeID] " &
                                  " LEFT JOIN [Param] AS [UOM] ON [UOM].[ID] = [WMS_ServiceChargeLine].[UOMID] " &
-                                 " WHERE [WMS_ServiceChargeLine].[ServiceChargeID] = " & typCharge.ID & " ORDER BY [WMS_ServiceChargeLine].[ID] "
-            Dim dtsLines As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+                                 " WHERE [WMS_ServiceChargeLine].[ServiceChargeID] = @ServiceChargeID ORDER BY [WMS_ServiceChargeLine].[ID] "
+            Dim dtsLines As DataSet = typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@ServiceChargeID", typCharge.ID}})
             Dim lstLines As New List(Of cls_WMS_ServiceChargeLine)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsLines)
                 Case TrueFalseErrorType.Error

@@ -48,7 +48,7 @@ Public Class clsStockOrderLine
     ''' </summary>
     Public Shared Function GetStockOrderLines(ByVal lStockOrderID As Long, ByVal typConnection As IConnectionVars, Optional ByVal sGridName As String = "") As DataView
         Try
-            Dim dtsLines As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_StockOrderLine(typConnection, " WHERE [StockOrderLine].[StockOrderID] = " & lStockOrderID & " ORDER BY [StockOrderLine].[ID] "))
+            Dim dtsLines As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_StockOrderLine(typConnection, " WHERE [StockOrderLine].[StockOrderID] = @StockOrderID ORDER BY [StockOrderLine].[ID] "), "Table", New Hashtable From {{"@StockOrderID", lStockOrderID}})
             If typConnection.dbcConnector.DatasetIsEmpty(dtsLines) = TrueFalseErrorType._Error Then
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 Return Nothing
@@ -143,7 +143,7 @@ Public Class clsStockOrderLine
         Try
             Dim lstLines As New List(Of cls_StockOrderLine)
             typStockOrder.StockOrderLines = lstLines.ToArray
-            Dim dtsLines As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_StockOrderLine(typConnection, " WHERE [StockOrderLine].[StockOrderID] = " & typStockOrder.ID & " ORDER BY [StockOrderLine].[ID] "))
+            Dim dtsLines As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_StockOrderLine(typConnection, " WHERE [StockOrderLine].[StockOrderID] = @StockOrderID ORDER BY [StockOrderLine].[ID] "), "Table", New Hashtable From {{"@StockOrderID", typStockOrder.ID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsLines)
                 Case TrueFalseErrorType._Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

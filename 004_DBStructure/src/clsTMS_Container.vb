@@ -9,7 +9,7 @@ Public Class clsTMS_Container
     Public Shared Function GetTMS_Container(ByVal lContainerID As Long, ByVal typConnection As IConnectionVars) As cls_TMS_Container
         Dim typContainer As New cls_TMS_Container
         Try
-            Dim dtsContainer As DataSet = typConnection.dbcConnector.GetDataSet("SELECT * FROM [TMS_Container] WHERE [ID] = " & lContainerID)
+            Dim dtsContainer As DataSet = typConnection.dbcConnector.GetDataSet("SELECT * FROM [TMS_Container] WHERE [ID] = @ID", "Table", New Hashtable From {{"@ID", lContainerID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsContainer)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

@@ -14,7 +14,7 @@ Public Class clsTimeZone
     Public Shared Function GetTimeZone(ByVal lTimeZoneID As Long, ByVal bLoadDSTDates As Boolean, ByVal typConnection As IConnectionVars) As cls_TimeZone
         Dim typTimeZone As New cls_TimeZone
         Try
-            Dim dtsData As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [ID], [Offset], [DSTUsedFlag] FROM [TimeZone] WHERE [ID] = " & lTimeZoneID)
+            Dim dtsData As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [ID], [Offset], [DSTUsedFlag] FROM [TimeZone] WHERE [ID] = @ID", "Table", New Hashtable From {{"@ID", lTimeZoneID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsData)
                 Case TrueFalseErrorType._Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
@@ -28,7 +28,7 @@ Public Class clsTimeZone
                 If Not IsDBNull(.Item("DSTUsedFlag")) Then typTimeZone.DSTUsedFlag = CType(CInt(.Item("DSTUsedFlag")), YesNoType)
             End With
             If bLoadDSTDates Then
-                Dim dtsDates As DataSet = typConnection.dbcConnector.GetDataSet(clsTimeZoneDSTDate.GetSQL_TimeZoneDSTDate(typConnection, " WHERE [TimeZoneID] = " & lTimeZoneID))
+                Dim dtsDates As DataSet = typConnection.dbcConnector.GetDataSet(clsTimeZoneDSTDate.GetSQL_TimeZoneDSTDate(typConnection, " WHERE [TimeZoneID] = @TimeZoneID"), "Table", New Hashtable From {{"@TimeZoneID", lTimeZoneID}})
                 If typConnection.dbcConnector.DatasetIsEmpty(dtsDates) = TrueFalseErrorType._False Then
                     Dim dtvDates As New DataView(dtsDates.Tables(0))
                     For lRow As Long = 0 To dtvDates.Count - 1

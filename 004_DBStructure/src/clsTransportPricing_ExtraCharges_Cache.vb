@@ -66,8 +66,8 @@ Public Class clsTransportPricing_ExtraCharges_Cache
                              typConnection.chlHandler.GenerateMLFieldStatement("Code", "CHRG", "CHRG_ML", "Code") &
                              " ISNULL([CHRG_ML].[Description], [CHRG].[Description]) AS [Description] " &
                              " FROM [ExtraCharge] AS [CHRG] LEFT JOIN [ExtraCharge_ML] AS [CHRG_ML] ON CHRG.ID = CHRG_ML.ExtraChargeID" &
-                             " AND CHRG_ML.LanguageID = " & typConnection.chlHandler.Language.CurrentLanguageID
-        Dim dtsCharges As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+                             " AND CHRG_ML.LanguageID = @LanguageID"
+        Dim dtsCharges As DataSet = typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@LanguageID", typConnection.chlHandler.Language.CurrentLanguageID}})
         If typConnection.dbcConnector.DatasetIsEmpty(dtsCharges) = TrueFalseErrorType.Error Then
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
             Return Nothing
