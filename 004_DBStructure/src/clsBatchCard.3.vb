@@ -388,8 +388,8 @@ Partial Public Class clsBatchCard
     End Function
 
     Private Shared Function ExecInsertHistory(ByVal lBatchCardID As Long, ByVal eAction As eBatchCardHistoryAction, ByVal typConnection As IConnectionVars) As Boolean
-        Return typConnection.dbcConnector.ExecTransaction(" INSERT INTO [VALLATRO_BatchCardHistory] ([LogWhen], [ActionType], [UserID], [BatchCardID]) VALUES (@LogWhen, " & CInt(eAction) & ", @UserID, @BatchCardID) " & vbNewLine,
-                                                          New Hashtable From {{"@LogWhen", Now}, {"@UserID", typConnection.chlHandler.UserID}, {"@BatchCardID", lBatchCardID}})
+        Return typConnection.dbcConnector.ExecTransaction(" INSERT INTO [VALLATRO_BatchCardHistory] ([LogWhen], [ActionType], [UserID], [BatchCardID]) VALUES (@LogWhen, @ActionType, @UserID, @BatchCardID) " & vbNewLine,
+                                                          New Hashtable From {{"@LogWhen", Now}, {"@ActionType", CInt(eAction)}, {"@UserID", typConnection.chlHandler.UserID}, {"@BatchCardID", lBatchCardID}})
     End Function
 
     Private Shared Function FinishTransaction(ByVal bOK As Boolean, ByVal bInTransaction As Boolean, ByVal typConnection As IConnectionVars) As Boolean
