@@ -16,9 +16,9 @@ Public Class clsBAS_Calendar
     Public Shared Function GetBASPeriod(ByVal dtDate As Date, ByRef typBASCalendar As cls_FMS_BAS_Calendar, ByVal bCheckOpen As Boolean, ByVal typConnection As IConnectionVars) As Boolean
         Try
             Dim sSQL As String = " SELECT [ID], ISNULL([StatusID],0) AS [StatusID] FROM [FMS_BAS_Calendar] "
-            sSQL &= " WHERE [PeriodStartDate] <= " & typConnection.dbcConnector.Date2SQL(dtDate.Date) & " AND [PeriodEndDate] >= " & typConnection.dbcConnector.Date2SQL(dtDate.Date)
+            sSQL &= " WHERE [PeriodStartDate] <= @Date AND [PeriodEndDate] >= @Date"
             sSQL &= " ORDER BY [PeriodStartDate] "
-            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@Date", If(dtDate.Year > 1900, CObj(dtDate.Date), DBNull.Value)}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

@@ -134,14 +134,14 @@ Public Class clsBOMProcess
             sSQL &= ", ISNULL([Product].[Wastage],0) AS [ProductWastagePercent] "
             sSQL &= ", [ProdAltUOM].[Code] AS [UOMCode], [ProdAltUOM].[Description] AS [UOMDesc] "
             sSQL &= ", [MFG_WorkCentre].[Code] AS [WorkCentreCode], [MFG_WorkCentre].[Description] AS [WorkCentreDesc] "
-            sSQL &= ", " & If(bIsAddedBOM, 1, 0) & " AS [IsAddedBOM] "
+            sSQL &= ", @IsAddedBOM AS [IsAddedBOM] "
             sSQL &= " FROM [MFG_BOMProcess] "
             sSQL &= " LEFT JOIN [Product] ON [Product].[ID] = [MFG_BOMProcess].[ProductID] "
             sSQL &= " LEFT JOIN [ProdAltUOM] ON [ProdAltUOM].[ID] = [MFG_BOMProcess].[UOMID] "
             sSQL &= " LEFT JOIN [MFG_WorkCentre] ON [MFG_WorkCentre].[ID] = [MFG_BOMProcess].[WorkCentreID] "
-            sSQL &= " WHERE [MFG_BOMProcess].[BOMID] = " & lBOMID
+            sSQL &= " WHERE [MFG_BOMProcess].[BOMID] = @BOMID"
             sSQL &= If(sOrderBy.Trim = "", " ORDER BY [MFG_BOMProcess].[SortingPosition] ", " " & sOrderBy)
-            dtsResult = typConnection.dbcConnector.GetDataSet(sSQL)
+            dtsResult = typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@BOMID", lBOMID}, {"@IsAddedBOM", If(bIsAddedBOM, 1, 0)}})
             If typConnection.dbcConnector.DatasetIsEmpty(dtsResult) = TrueFalseErrorType.False Then
                 For Each dtrRow As DataRow In dtsResult.Tables(0).Rows
                     lMaxPosition = Math.Max(lMaxPosition, CLng(Val(dtrRow("SortingPosition").ToString)))

@@ -84,15 +84,18 @@ Public Class clsBatchCardLine
         Return typLine
     End Function
 
-    Public Shared Function GetSQL_Insert_VALLATRO_BatchCardLine(ByVal typLine As cls_VALLATRO_BatchCardLine, ByVal typConnection As IConnectionVars) As String
+    Public Shared Function GetSQL_Insert_VALLATRO_BatchCardLine(ByVal typLine As cls_VALLATRO_BatchCardLine, ByVal typConnection As IConnectionVars, ByVal htParameters As Hashtable, ByVal iLine As Integer) As String
         Dim sSQL As String
         With typLine
             sSQL = " INSERT INTO [VALLATRO_BatchCardLine] ([BatchCardID], [ProductID], [StdQuantity], [UOMID], [ActualQuantity], [Notes], [SOHStdQuantity], [SOHActualQty]"
             sSQL &= ", [ProductCost], [MixName], [SOHStdQtyCompleted], [IsPackaging], [IsPrePack], [Wastage], [TargetAmount], [TargetUOMID]) VALUES ("
-            sSQL &= .BatchCardID & ", " & .ProductID & ", " & CStr(.StdQuantity) & ", " & .UOMID & ", " & CStr(.ActualQuantity)
-            sSQL &= ", " & typConnection.dbcConnector.Str2SQL(.Notes) & ", " & CStr(.SOHStdQuantity) & ", " & CStr(.SOHActualQty)
-            sSQL &= ", " & CStr(.ProductCost) & ", " & typConnection.dbcConnector.Str2SQL(.MixName) & ", " & CStr(.SOHStdQtyCompleted)
-            sSQL &= ", " & CInt(.IsPackaging) & ", " & CInt(.IsPrePack) & ", " & CStr(.Wastage) & ", " & CStr(.TargetAmount) & ", " & .TargetUOMID & ") " & vbNewLine
+            Dim oValues() As Object = {.BatchCardID, .ProductID, .StdQuantity, .UOMID, .ActualQuantity, If(.Notes, ""), .SOHStdQuantity, .SOHActualQty,
+                .ProductCost, If(.MixName, ""), .SOHStdQtyCompleted, CInt(.IsPackaging), CInt(.IsPrePack), .Wastage, .TargetAmount, .TargetUOMID}
+            For i As Integer = 0 To oValues.Length - 1
+                sSQL &= If(i = 0, "", ", ") & "@Line" & iLine & "_" & i
+                htParameters.Add("@Line" & iLine & "_" & i, oValues(i))
+            Next
+            sSQL &= ") " & vbNewLine
         End With
         Return sSQL
     End Function
@@ -104,13 +107,14 @@ Public Class clsBatchCardLine
     Public Shared Function SaveBatchCardLines(ByVal typBatchCard As cls_VALLATRO_BatchCard, ByVal typConnection As IConnectionVars) As Boolean
         Try
             If typBatchCard.BatchLines Is Nothing Then Return True
-            Dim sSQL As String = " DELETE FROM [VALLATRO_BatchCardLine] WHERE [BatchCardID] = " & typBatchCard.ID & vbNewLine
+            Dim htParameters As New Hashtable From {{"@BatchCardID", typBatchCard.ID}}
+            Dim sSQL As String = " DELETE FROM [VALLATRO_BatchCardLine] WHERE [BatchCardID] = @BatchCardID" & vbNewLine
             For Each typLine As cls_VALLATRO_BatchCardLine In typBatchCard.BatchLines
                 If typLine Is Nothing Then Continue For
                 typLine.BatchCardID = typBatchCard.ID
-                sSQL &= GetSQL_Insert_VALLATRO_BatchCardLine(typLine, typConnection)
+                sSQL &= GetSQL_Insert_VALLATRO_BatchCardLine(typLine, typConnection, htParameters, htParameters.Count)
             Next
-            Dim bOK As Boolean = typConnection.dbcConnector.ExecTransaction(sSQL)
+            Dim bOK As Boolean = typConnection.dbcConnector.ExecTransaction(sSQL, htParameters)
             If Not bOK Then typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
             Return bOK
         Catch ex As Exception

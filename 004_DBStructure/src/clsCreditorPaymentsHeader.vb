@@ -15,7 +15,7 @@ Public Class clsCreditorPaymentsHeader
     Public Shared Function GetFMS_CreditorPaymentsHeader(ByVal lCreditorPaymentID As Long, ByVal typConnection As IConnectionVars) As cls_FMS_CreditorPaymentsHeader
         Dim typPayment As New cls_FMS_CreditorPaymentsHeader
         Try
-            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [ID], [PaymentNo], [PaymentDate], [CreditorID] FROM [FMS_CreditorPaymentsHeader] WHERE [ID] = " & lCreditorPaymentID)
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [ID], [PaymentNo], [PaymentDate], [CreditorID] FROM [FMS_CreditorPaymentsHeader] WHERE [ID] = @ID", "Table", New Hashtable From {{"@ID", lCreditorPaymentID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

@@ -447,15 +447,19 @@ Partial Public Class clsCustomerOrder
             Dim dExcess As Double = CDbl(typBin.ReservedQty) - CDbl(typBin.SOHQty)
             If dExcess <= 0 Then Return True
 
-            Dim dtsReservations As DataSet = typConnection.dbcConnector.GetDataSet("SELECT ID, SOHQtyShipped FROM CustomerOrderBatchDetail WHERE ProdWHBatchBinID = " & lProdWHBatchBinID &
-                                                                                   " AND PickedFlag = 0 AND SOHQtyShipped > 0 ORDER BY CustomerOrderID DESC, ID DESC")
-            Dim sSameStock As String = " WHERE ID <> " & lProdWHBatchBinID & " AND PrincipalID = " & typBin.PrincipalID & " AND ProductID = " & typBin.ProductID &
-                                       " AND WarehouseID = " & typBin.WarehouseID & " AND GradeID = " & typBin.GradeID & " AND BinLocationID > 0 " &
-                                       " AND Serial_Batch = " & typConnection.dbcConnector.Str2SQL(If(typBin.Serial_Batch, "")) &
-                                       If(typBin.UseByDate = Date.MinValue, " AND UseByDate IS NULL ", " AND UseByDate = " & typConnection.dbcConnector.Date2SQL(typBin.UseByDate)) &
-                                       If(typBin.MfgDate = Date.MinValue, " AND MfgDate IS NULL ", " AND MfgDate = " & typConnection.dbcConnector.Date2SQL(typBin.MfgDate)) &
+            Dim htParameters As New Hashtable From {{"@ProdWHBatchBinID", lProdWHBatchBinID}, {"@PrincipalID", typBin.PrincipalID}, {"@ProductID", typBin.ProductID},
+                                                    {"@WarehouseID", typBin.WarehouseID}, {"@GradeID", typBin.GradeID}, {"@Serial_Batch", If(typBin.Serial_Batch, "")},
+                                                    {"@UseByDate", If(typBin.UseByDate.Year > 1900, CObj(typBin.UseByDate), DBNull.Value)},
+                                                    {"@MfgDate", If(typBin.MfgDate.Year > 1900, CObj(typBin.MfgDate), DBNull.Value)}}
+            Dim dtsReservations As DataSet = typConnection.dbcConnector.GetDataSet("SELECT ID, SOHQtyShipped FROM CustomerOrderBatchDetail WHERE ProdWHBatchBinID = @ProdWHBatchBinID" &
+                                                                                   " AND PickedFlag = 0 AND SOHQtyShipped > 0 ORDER BY CustomerOrderID DESC, ID DESC", "Table", htParameters)
+            Dim sSameStock As String = " WHERE ID <> @ProdWHBatchBinID AND PrincipalID = @PrincipalID AND ProductID = @ProductID" &
+                                       " AND WarehouseID = @WarehouseID AND GradeID = @GradeID AND BinLocationID > 0 " &
+                                       " AND Serial_Batch = @Serial_Batch" &
+                                       If(typBin.UseByDate = Date.MinValue, " AND UseByDate IS NULL ", " AND UseByDate = @UseByDate") &
+                                       If(typBin.MfgDate = Date.MinValue, " AND MfgDate IS NULL ", " AND MfgDate = @MfgDate") &
                                        " AND SOHQty - ReservedQty > 0 ORDER BY BinLocationID "
-            Dim dtsOtherRows As DataSet = typConnection.dbcConnector.GetDataSet("SELECT ID, SOHQty - ReservedQty AS FreeQty FROM WMS_ProdWHBatchBin " & sSameStock)
+            Dim dtsOtherRows As DataSet = typConnection.dbcConnector.GetDataSet("SELECT ID, SOHQty - ReservedQty AS FreeQty FROM WMS_ProdWHBatchBin " & sSameStock, "Table", htParameters)
             If typConnection.dbcConnector.DatasetIsEmpty(dtsReservations) <> TrueFalseErrorType.False OrElse
                typConnection.dbcConnector.DatasetIsEmpty(dtsOtherRows) <> TrueFalseErrorType.False Then Return False
 
@@ -464,6 +468,7 @@ Partial Public Class clsCustomerOrder
                 lstFree.Add(New KeyValuePair(Of Long, Double)(CLng(rowOther("ID")), CDbl(rowOther("FreeQty"))))
             Next
             Dim sbSQL As New StringBuilder
+            Dim htMoves As New Hashtable
             For Each rowReservation As DataRow In dtsReservations.Tables(0).Rows
                 If dExcess <= 0 Then Exit For
                 Dim dQty As Double = CDbl(rowReservation("SOHQtyShipped"))
@@ -471,7 +476,10 @@ Partial Public Class clsCustomerOrder
                 If iTarget < 0 Then Continue For
                 Dim lTargetID As Long = lstFree(iTarget).Key
                 lstFree(iTarget) = New KeyValuePair(Of Long, Double)(lTargetID, lstFree(iTarget).Value - dQty)
-                sbSQL.AppendLine("UPDATE CustomerOrderBatchDetail SET ProdWHBatchBinID = " & lTargetID & " WHERE ID = " & CLng(rowReservation("ID")))
+                Dim sMove As String = CStr(htMoves.Count)
+                sbSQL.AppendLine("UPDATE CustomerOrderBatchDetail SET ProdWHBatchBinID = @TargetID" & sMove & " WHERE ID = @ReservationID" & sMove)
+                htMoves.Add("@TargetID" & sMove, lTargetID)
+                htMoves.Add("@ReservationID" & sMove, CLng(rowReservation("ID")))
                 sbSQL.AppendLine(clsProductWarehouseBatchBin.GetSQL_IncreaseAmounts(-dQty, 0, lProdWHBatchBinID, typConnection))
                 sbSQL.AppendLine(clsProductWarehouseBatchBin.GetSQL_IncreaseAmounts(dQty, 0, lTargetID, typConnection))
                 dExcess -= dQty
@@ -479,7 +487,7 @@ Partial Public Class clsCustomerOrder
             If sbSQL.Length = 0 Then Return False
 
             typConnection.dbcConnector.BeginTransaction()
-            bResult = typConnection.dbcConnector.ExecTransaction(sbSQL.ToString)
+            bResult = typConnection.dbcConnector.ExecTransaction(sbSQL.ToString, htMoves)
             If bResult Then bResult = typConnection.dbcConnector.CommitTransaction()
             If Not bResult Then typConnection.dbcConnector.RollbackTransaction()
             If bResult Then bResult = (dExcess <= 0)

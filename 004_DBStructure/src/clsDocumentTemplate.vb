@@ -16,7 +16,7 @@ Public Class clsDocumentTemplate
     Public Shared Function GetDocumentTemplate(ByVal lDocumentTemplateID As Long, ByVal lReferenceID As Long, ByVal typConnection As IConnectionVars) As cls_DocumentTemplate
         Dim typDocument As New cls_DocumentTemplate
         Try
-            Dim dtsData As DataSet = typConnection.dbcConnector.GetDataSet("SELECT * FROM [DocumentTemplate] WHERE [ID] = " & lDocumentTemplateID)
+            Dim dtsData As DataSet = typConnection.dbcConnector.GetDataSet("SELECT * FROM [DocumentTemplate] WHERE [ID] = @ID", "Table", New Hashtable From {{"@ID", lDocumentTemplateID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsData)
                 Case TrueFalseErrorType._Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

@@ -137,10 +137,10 @@ Public Class clsEmail
 	Public Shared Function GetEmail_Dataset(eReferenceType As ReferenceType, lReferenceID As Long, typConnection As IConnectionVars, Optional lEmailTypeID As Long = 0, Optional bDefaultOnly As Boolean = False) As DataSet
 		Dim dtsData As DataSet = Nothing
 		Try
-			Dim sCondition As String = " WHERE [ReferenceID] = " & lReferenceID & " AND [ReferenceType] = " & CInt(eReferenceType)
-			If lEmailTypeID > 0 Then sCondition &= " AND [EmailTypeID] = " & lEmailTypeID
+			Dim sCondition As String = " WHERE [ReferenceID] = @ReferenceID AND [ReferenceType] = @ReferenceType"
+			If lEmailTypeID > 0 Then sCondition &= " AND [EmailTypeID] = @EmailTypeID"
 			If bDefaultOnly Then sCondition &= " AND [IsDefault] = 1 "
-			dtsData = typConnection.dbcConnector.GetDataSet(GetSQL_Email(typConnection, sCondition))
+			dtsData = typConnection.dbcConnector.GetDataSet(GetSQL_Email(typConnection, sCondition), "Table", New Hashtable From {{"@ReferenceID", lReferenceID}, {"@ReferenceType", CInt(eReferenceType)}, {"@EmailTypeID", lEmailTypeID}})
 			If typConnection.dbcConnector.DatasetIsEmpty(dtsData) = TrueFalseErrorType._Error Then
 				typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException)
 			End If

@@ -58,35 +58,41 @@ Public Class clsEmailLogLines
         Return sSQL
     End Function
 
-    Public Shared Function GetSQL_Update_EmailLogLines(ByVal typEmailLogLines As cls_EmailLogLines, ByVal typConnection As IConnectionVars) As String
+    Public Shared Function GetSQL_Update_EmailLogLines(ByVal typEmailLogLines As cls_EmailLogLines, ByVal typConnection As IConnectionVars, ByRef htParameters As Hashtable) As String
         Dim sSQL As String = ""
         Try
             With typEmailLogLines
                 sSQL = " UPDATE [EmailLogLines] SET "
-                sSQL &= "  [HeaderID] = " & .HeaderID
-                sSQL &= ", [RefID] = " & .RefID
-                sSQL &= ", [Subject] = " & typConnection.dbcConnector.Str2SQL(.Subject)
-                sSQL &= ", [Sender] = " & typConnection.dbcConnector.Str2SQL(.Sender)
-                sSQL &= ", [CC] = " & typConnection.dbcConnector.Str2SQL(.CC)
-                sSQL &= ", [BCC] = " & typConnection.dbcConnector.Str2SQL(.BCC)
-                sSQL &= ", [TypeID] = " & .TypeID
-                sSQL &= ", [ReplyTo] = " & typConnection.dbcConnector.Str2SQL(.ReplyTo)
-                sSQL &= ", [RefNo] = " & typConnection.dbcConnector.Str2SQL(.RefNo)
+                sSQL &= "  [HeaderID] = @HeaderID"
+                sSQL &= ", [RefID] = @RefID"
+                sSQL &= ", [Subject] = @Subject"
+                sSQL &= ", [Sender] = @Sender"
+                sSQL &= ", [CC] = @CC"
+                sSQL &= ", [BCC] = @BCC"
+                sSQL &= ", [TypeID] = @TypeID"
+                sSQL &= ", [ReplyTo] = @ReplyTo"
+                sSQL &= ", [RefNo] = @RefNo"
                 sSQL &= ", [LastUpdated] = GETDATE() "
-                sSQL &= ", [LastUserID] = " & typConnection.chlHandler.UserID
-                sSQL &= ", [StatusID] = " & .StatusID
-                sSQL &= ", [Emailbody] = " & typConnection.dbcConnector.Str2SQL(.Emailbody)
-                sSQL &= ", [NumField1] = " & Str(.NumField1)
-                sSQL &= ", [NumField2] = " & Str(.NumField2)
-                sSQL &= ", [NumField3] = " & Str(.NumField3)
-                sSQL &= ", [TextField1] = " & typConnection.dbcConnector.Str2SQL(.TextField1)
-                sSQL &= ", [TextField2] = " & typConnection.dbcConnector.Str2SQL(.TextField2)
-                sSQL &= ", [TextField3] = " & typConnection.dbcConnector.Str2SQL(.TextField3)
-                sSQL &= ", [GroupID] = " & .GroupID
-                sSQL &= ", [GroupStatusID] = " & .GroupStatusID
-                If .ScheduleTime = Date.MinValue Then sSQL &= ", [ScheduleTime] = NULL" Else sSQL &= ", [ScheduleTime] = " & typConnection.dbcConnector.Date2SQL(.ScheduleTime)
-                sSQL &= ", [SendAsOneEmail] = " & CInt(.SendAsOneEmail)
-                sSQL &= " WHERE [ID] = " & .ID & vbCrLf
+                sSQL &= ", [LastUserID] = @LastUserID"
+                sSQL &= ", [StatusID] = @StatusID"
+                sSQL &= ", [Emailbody] = @Emailbody"
+                sSQL &= ", [NumField1] = @NumField1"
+                sSQL &= ", [NumField2] = @NumField2"
+                sSQL &= ", [NumField3] = @NumField3"
+                sSQL &= ", [TextField1] = @TextField1"
+                sSQL &= ", [TextField2] = @TextField2"
+                sSQL &= ", [TextField3] = @TextField3"
+                sSQL &= ", [GroupID] = @GroupID"
+                sSQL &= ", [GroupStatusID] = @GroupStatusID"
+                If .ScheduleTime = Date.MinValue Then sSQL &= ", [ScheduleTime] = NULL" Else sSQL &= ", [ScheduleTime] = @ScheduleTime"
+                sSQL &= ", [SendAsOneEmail] = @SendAsOneEmail"
+                sSQL &= " WHERE [ID] = @ID" & vbCrLf
+                htParameters = New Hashtable From {{"@HeaderID", .HeaderID}, {"@RefID", .RefID}, {"@Subject", If(.Subject, "")}, {"@Sender", If(.Sender, "")}, {"@CC", If(.CC, "")},
+                    {"@BCC", If(.BCC, "")}, {"@TypeID", .TypeID}, {"@ReplyTo", If(.ReplyTo, "")}, {"@RefNo", If(.RefNo, "")}, {"@LastUserID", typConnection.chlHandler.UserID},
+                    {"@StatusID", .StatusID}, {"@Emailbody", If(.Emailbody, "")}, {"@NumField1", .NumField1}, {"@NumField2", .NumField2}, {"@NumField3", .NumField3},
+                    {"@TextField1", If(.TextField1, "")}, {"@TextField2", If(.TextField2, "")}, {"@TextField3", If(.TextField3, "")}, {"@GroupID", .GroupID},
+                    {"@GroupStatusID", .GroupStatusID}, {"@ScheduleTime", If(.ScheduleTime.Year > 1900, CObj(.ScheduleTime), DBNull.Value)},
+                    {"@SendAsOneEmail", CInt(.SendAsOneEmail)}, {"@ID", .ID}}
             End With
         Catch ex As Exception
             sSQL = "EXEC LogCriticalError '" & System.Reflection.MethodBase.GetCurrentMethod().Name & "'"
@@ -110,7 +116,8 @@ Public Class clsEmailLogLines
             bReturn = True
             For Each typLine As cls_EmailLogLines In lstEmailLogLines
                 If typLine.ID > 0 Then
-                    bReturn = typConnection.dbcConnector.ExecTransaction(GetSQL_Update_EmailLogLines(typLine, typConnection))
+                    Dim htParameters As Hashtable = Nothing
+                    bReturn = typConnection.dbcConnector.ExecTransaction(GetSQL_Update_EmailLogLines(typLine, typConnection, htParameters), htParameters)
                 Else
                     If typLine.LastUserID = 0 Then typLine.LastUserID = typConnection.chlHandler.UserID
                     bReturn = typConnection.dbcConnector.ExecTransaction(GetSQL_Insert_EmailLogLines(typLine, typConnection, ""))
@@ -176,9 +183,9 @@ Public Class clsEmailLogLines
         sSQL = " SELECT [EmailLogLines].*, [EmailLogHeader].[EmailAndExportType] AS [HeaderEmailAndExportType] "
         sSQL &= " FROM [EmailLogLines] "
         sSQL &= " INNER JOIN [EmailLogHeader] ON [EmailLogHeader].[ID] = [EmailLogLines].[HeaderID] "
-        sSQL &= " WHERE [EmailLogLines].[StatusID] = " & StatusID(eStatus, typConnection)
+        sSQL &= " WHERE [EmailLogLines].[StatusID] = @StatusID"
         sSQL &= " ORDER BY [EmailLogLines].[ID] "
-        Return typConnection.dbcConnector.GetDataSet(sSQL)
+        Return typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@StatusID", StatusID(eStatus, typConnection)}})
     End Function
 
     ''' <summary>The line of row iRow of the dataset's first table, with its addresses.</summary>
@@ -213,7 +220,7 @@ Public Class clsEmailLogLines
                 .SendAsOneEmail = CType(CInt(NzLong(drwRow("SendAsOneEmail"))), YesNoType)
                 If dtsData.Tables(0).Columns.Contains("HeaderEmailAndExportType") Then ._HeaderEmailAndExportType = CInt(NzLong(drwRow("HeaderEmailAndExportType")))
             End With
-            Dim dtsAddress As DataSet = typConnection.dbcConnector.GetDataSet(clsEmailLogLineAddress.GetSQL_EmailLogLineAddress(typConnection, " WHERE [EmailLogLineID] = " & typLine.ID))
+            Dim dtsAddress As DataSet = typConnection.dbcConnector.GetDataSet(clsEmailLogLineAddress.GetSQL_EmailLogLineAddress(typConnection, " WHERE [EmailLogLineID] = @EmailLogLineID"), "Table", New Hashtable From {{"@EmailLogLineID", typLine.ID}})
             If typConnection.dbcConnector.DatasetIsEmpty(dtsAddress) = TrueFalseErrorType._False Then
                 For Each drwAddress As DataRow In dtsAddress.Tables(0).Rows
                     typLine.Addresses.Add(clsEmailLogLineAddress.Populate_EmailLogLineAddress(drwAddress, typConnection))

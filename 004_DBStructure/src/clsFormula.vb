@@ -16,10 +16,10 @@ Public Class clsFormula
     ''' The first formula that sCondition (" WHERE ...") selects, or an empty one; bLoadLines adds
     ''' its lines (with the country of origin when bGetCountryOrigin), bLoadCosts its costs.
     ''' </summary>
-    Public Shared Function GetVALLATRO_Formula(ByVal sCondition As String, ByVal typConnection As IConnectionVars, ByVal bLoadLines As Boolean, ByVal bLoadCosts As Boolean, Optional ByVal bGetCountryOrigin As Boolean = False) As cls_VALLATRO_Formula
+    Public Shared Function GetVALLATRO_Formula(ByVal sCondition As String, ByVal typConnection As IConnectionVars, ByVal bLoadLines As Boolean, ByVal bLoadCosts As Boolean, Optional ByVal bGetCountryOrigin As Boolean = False, Optional ByVal htParameters As Hashtable = Nothing) As cls_VALLATRO_Formula
         Dim typFormula As New cls_VALLATRO_Formula
         Try
-            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [ID], [Code], ISNULL([BaseQty],0) AS [BaseQty], ISNULL([UOMID],0) AS [UOMID] FROM [VALLATRO_Formula] " & sCondition)
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [ID], [Code], ISNULL([BaseQty],0) AS [BaseQty], ISNULL([UOMID],0) AS [UOMID] FROM [VALLATRO_Formula] " & sCondition, "Table", htParameters)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
@@ -50,7 +50,7 @@ Public Class clsFormula
     End Function
 
     Public Shared Function GetVALLATRO_Formula(ByVal lFormulaID As Long, ByVal typConnection As IConnectionVars, ByVal bLoadLines As Boolean, ByVal bLoadCosts As Boolean, Optional ByVal bGetCountryOrigin As Boolean = False) As cls_VALLATRO_Formula
-        Return GetVALLATRO_Formula(" WHERE [ID] = " & lFormulaID, typConnection, bLoadLines, bLoadCosts, bGetCountryOrigin)
+        Return GetVALLATRO_Formula(" WHERE [ID] = @FormulaID", typConnection, bLoadLines, bLoadCosts, bGetCountryOrigin, New Hashtable From {{"@FormulaID", lFormulaID}})
     End Function
 
     ''' <summary>
@@ -62,15 +62,15 @@ Public Class clsFormula
             Dim sSQL As String = " SELECT [ID], [Code], [Description] FROM [VALLATRO_Formula] "
             Select Case eSearch
                 Case eSearchField.ID
-                    sSQL &= " WHERE [ID] = " & lID
+                    sSQL &= " WHERE [ID] = @ID"
                 Case eSearchField.Code
-                    sSQL &= " WHERE [Code] = " & chlHandler.DatabaseObject.Str2SQL(sCode)
+                    sSQL &= " WHERE [Code] = @Code"
                 Case eSearchField.Description
-                    sSQL &= " WHERE [Description] = " & chlHandler.DatabaseObject.Str2SQL(sDescription)
+                    sSQL &= " WHERE [Description] = @Description"
                 Case Else
                     Return False
             End Select
-            Dim dtsDataSet As DataSet = chlHandler.DatabaseObject.GetDataSet(sSQL)
+            Dim dtsDataSet As DataSet = chlHandler.DatabaseObject.GetDataSet(sSQL, "Table", New Hashtable From {{"@ID", lID}, {"@Code", If(sCode, "")}, {"@Description", If(sDescription, "")}})
             Select Case chlHandler.DatabaseObject.DatasetIsEmpty(dtsDataSet)
                 Case TrueFalseErrorType.Error
                     chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, chlHandler.DatabaseObject.GetErrorException, MsgBoxStyle.Critical)

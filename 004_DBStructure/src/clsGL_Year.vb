@@ -15,7 +15,7 @@ Public Class clsGL_Year
     Public Shared Function GetFMS_GL_Year(ByVal lYearID As Long, ByVal typConnection As IConnectionVars) As cls_FMS_GL_Year
         Dim typYear As New cls_FMS_GL_Year
         Try
-            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT * FROM [FMS_GL_Year] WHERE [ID] = " & lYearID)
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT * FROM [FMS_GL_Year] WHERE [ID] = @ID", "Table", New Hashtable From {{"@ID", lYearID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

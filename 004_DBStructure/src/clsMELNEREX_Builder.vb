@@ -37,7 +37,7 @@ Public Class clsMELNEREX_Builder
     Public Shared Function GetMELNEREXBuilder(ByVal lID As Long, ByVal typConnection As IConnectionVars) As cls_MELNEREX_Builder
         Dim typBuilder As New cls_MELNEREX_Builder(typConnection)
         Try
-            Dim dtsData As DataSet = typConnection.dbcConnector.GetDataSet("SELECT * FROM [MELNEREX_Builder] WHERE [ID] = " & lID)
+            Dim dtsData As DataSet = typConnection.dbcConnector.GetDataSet("SELECT * FROM [MELNEREX_Builder] WHERE [ID] = @ID", "Table", New Hashtable From {{"@ID", lID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsData)
                 Case TrueFalseErrorType._Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
@@ -50,7 +50,7 @@ Public Class clsMELNEREX_Builder
             typBuilder._Orig_TypeID = typBuilder.TypeID
 
             Dim dicViews As New Dictionary(Of Long, cls_MELNEREX_Builder_View)
-            Dim dtsViews As DataSet = typConnection.dbcConnector.GetDataSet("SELECT * FROM [MELNEREX_Builder_View] WHERE [MELNEREXBuilderID] = " & lID & " ORDER BY [ViewOrder], [ID]")
+            Dim dtsViews As DataSet = typConnection.dbcConnector.GetDataSet("SELECT * FROM [MELNEREX_Builder_View] WHERE [MELNEREXBuilderID] = @ID ORDER BY [ViewOrder], [ID]", "Table", New Hashtable From {{"@ID", lID}})
             If typConnection.dbcConnector.DatasetIsEmpty(dtsViews) = TrueFalseErrorType._False Then
                 For Each drwView As DataRow In dtsViews.Tables(0).Rows
                     Dim typView As New cls_MELNEREX_Builder_View
@@ -63,7 +63,7 @@ Public Class clsMELNEREX_Builder
                 Next
             End If
 
-            Dim dtsFields As DataSet = typConnection.dbcConnector.GetDataSet("SELECT * FROM [MELNEREX_Builder_Field] WHERE [MELNEREXBuilderID] = " & lID & " ORDER BY [FieldOrder], [ID]")
+            Dim dtsFields As DataSet = typConnection.dbcConnector.GetDataSet("SELECT * FROM [MELNEREX_Builder_Field] WHERE [MELNEREXBuilderID] = @ID ORDER BY [FieldOrder], [ID]", "Table", New Hashtable From {{"@ID", lID}})
             If typConnection.dbcConnector.DatasetIsEmpty(dtsFields) = TrueFalseErrorType._False Then
                 For Each drwField As DataRow In dtsFields.Tables(0).Rows
                     Dim typField As New cls_MELNEREX_Builder_Field

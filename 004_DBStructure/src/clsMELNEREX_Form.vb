@@ -17,17 +17,17 @@ Public Class clsMELNEREX_Form
     ''' The form with this ID, fully loaded; a new form (ID 0) when none is found.
     ''' </summary>
     Public Function GetMELNEREX_Form(ByVal lID As Long) As cls_MELNEREX_Form
-        Return GetMELNEREX_Form(" WHERE [ID] = " & lID)
+        Return GetMELNEREX_Form(" WHERE [ID] = @ID", New Hashtable From {{"@ID", lID}})
     End Function
 
     ''' <summary>
     ''' The first form matching sWhere (a complete clause with its own WHERE), fully loaded; a new
     ''' form (ID 0) when none matches.
     ''' </summary>
-    Public Function GetMELNEREX_Form(ByVal sWhere As String) As cls_MELNEREX_Form
+    Public Function GetMELNEREX_Form(ByVal sWhere As String, Optional ByVal htParameters As Hashtable = Nothing) As cls_MELNEREX_Form
         Dim typForm As New cls_MELNEREX_Form
         Try
-            Dim lstForms As List(Of cls_MELNEREX_Form) = GetForms(sWhere, False)
+            Dim lstForms As List(Of cls_MELNEREX_Form) = GetForms(sWhere, False, htParameters)
             If lstForms.Count > 0 Then typForm = lstForms(0)
         Catch ex As Exception
             _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
@@ -57,10 +57,10 @@ Public Class clsMELNEREX_Form
         Return False
     End Function
 
-    Private Function GetForms(ByVal sWhere As String, ByVal bLite As Boolean) As List(Of cls_MELNEREX_Form)
+    Private Function GetForms(ByVal sWhere As String, ByVal bLite As Boolean, Optional ByVal htParameters As Hashtable = Nothing) As List(Of cls_MELNEREX_Form)
         Dim lstForms As New List(Of cls_MELNEREX_Form)
         Try
-            Dim dtsForms As DataSet = _typConnection.dbcConnector.GetDataSet("SELECT * FROM [MELNEREX_Form] " & sWhere)
+            Dim dtsForms As DataSet = _typConnection.dbcConnector.GetDataSet("SELECT * FROM [MELNEREX_Form] " & sWhere, "Table", htParameters)
             Select Case _typConnection.dbcConnector.DatasetIsEmpty(dtsForms)
                 Case TrueFalseErrorType.Error
                     _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, _typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

@@ -9,7 +9,7 @@ Public Class clsManifestQueue
     ''' </summary>
     Public Shared Function DoesPartialSaveRecordsExist(ByVal lManifestID As Long, ByVal eStatus As e_ManifestStatus, ByVal typConnection As IConnectionVars) As Boolean
         Try
-            Dim dtsQueue As DataSet = typConnection.dbcConnector.GetDataSet("SELECT TOP 1 ID FROM PDA_ManifestQueue WHERE ManifestID = " & lManifestID & " AND Processed = 1")
+            Dim dtsQueue As DataSet = typConnection.dbcConnector.GetDataSet("SELECT TOP 1 ID FROM PDA_ManifestQueue WHERE ManifestID = @ManifestID AND Processed = 1", "Table", New Hashtable From {{"@ManifestID", lManifestID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsQueue)
                 Case TrueFalseErrorType.False
                     Return True

@@ -9,7 +9,7 @@ Public Class clsPalletLoad
     Public Shared Function GetWMS_PalletLoad(ByVal lPalletLoadID As Long, ByVal typConnection As IConnectionVars) As cls_WMS_PalletLoad
         Dim typPalletLoad As New cls_WMS_PalletLoad
         Try
-            Dim dtsLoad As DataSet = typConnection.dbcConnector.GetDataSet("SELECT * FROM [WMS_PalletLoad] WHERE [ID] = " & lPalletLoadID)
+            Dim dtsLoad As DataSet = typConnection.dbcConnector.GetDataSet("SELECT * FROM [WMS_PalletLoad] WHERE [ID] = @ID", "Table", New Hashtable From {{"@ID", lPalletLoadID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsLoad)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

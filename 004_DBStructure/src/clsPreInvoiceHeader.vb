@@ -50,7 +50,7 @@ Public Class clsPreInvoiceHeader
     Public Shared Function GetFMS_PreInvoiceHeader(ByVal lPreInvoiceID As Long, ByVal typConnection As IConnectionVars) As cls_FMS_PreInvoiceHeader
         Dim typHeader As New cls_FMS_PreInvoiceHeader
         Try
-            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT * FROM [FMS_PreInvoiceHeader] WHERE [ID] = " & lPreInvoiceID)
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT * FROM [FMS_PreInvoiceHeader] WHERE [ID] = @ID", "Table", New Hashtable From {{"@ID", lPreInvoiceID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

@@ -50,10 +50,10 @@ Public Class clsProcedureFinProduct
     Public Shared Function SaveProcedureFinProducts(ByVal typProcedure As cls_VALLATRO_Procedure, ByVal typConnection As IConnectionVars) As Boolean
         Try
             If typProcedure._OriginalID <= 0 OrElse typProcedure._OriginalID = typProcedure.ID Then Return True
-            Dim sSQL As String = " DECLARE @ProcedureID BIGINT = " & typProcedure.ID & vbNewLine
+            Dim sSQL As String = " DECLARE @ProcedureID BIGINT = @NewProcedureID" & vbNewLine
             sSQL &= " IF NOT EXISTS (SELECT [ID] FROM [VALLATRO_ProcedureFinProduct] WHERE [ProcedureID] = @ProcedureID) " & vbNewLine
             sSQL &= GetSQL_CopyProcedureFinProduct(typProcedure._OriginalID, typConnection)
-            Return typConnection.dbcConnector.ExecTransaction(sSQL)
+            Return typConnection.dbcConnector.ExecTransaction(sSQL, New Hashtable From {{"@NewProcedureID", typProcedure.ID}})
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try

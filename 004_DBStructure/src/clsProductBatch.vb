@@ -24,9 +24,9 @@ Public Class clsProductBatch
     ''' </summary>
     Public Shared Function GetDocumentBatches(ByVal eReferenceType As ReferenceType, ByVal lDocumentID As Long, ByVal typConnection As IConnectionVars) As DataSet
         Try
-            Dim sSQL As String = " SELECT * FROM [WMS_ProductBatch] WHERE [DocumentType] = " & CInt(GetDocumentType(eReferenceType)) &
-                                 " AND [DocumentID] = " & lDocumentID & " ORDER BY [DocumentLineID] "
-            Return typConnection.dbcConnector.GetDataSet(sSQL)
+            Dim sSQL As String = " SELECT * FROM [WMS_ProductBatch] WHERE [DocumentType] = @DocumentType" &
+                                 " AND [DocumentID] = @DocumentID ORDER BY [DocumentLineID] "
+            Return typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@DocumentType", CInt(GetDocumentType(eReferenceType))}, {"@DocumentID", lDocumentID}})
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try

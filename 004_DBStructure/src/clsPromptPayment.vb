@@ -17,7 +17,7 @@ Public Class clsPromptPayment
     Public Shared Function GetFMS_PromptPayment(ByVal lPromptPaymentID As Long, ByVal typConnection As IConnectionVars, ByVal bLoadLines As Boolean) As cls_FMS_PromptPayment
         Dim typPayment As New cls_FMS_PromptPayment
         Try
-            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT * FROM [FMS_PromptPayment] WHERE [ID] = " & lPromptPaymentID)
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT * FROM [FMS_PromptPayment] WHERE [ID] = @ID", "Table", New Hashtable From {{"@ID", lPromptPaymentID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

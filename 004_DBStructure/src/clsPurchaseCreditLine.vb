@@ -20,8 +20,8 @@ Public Class clsPurchaseCreditLine
                                  " LEFT JOIN [Product] ON [Product].[ID] = [PurchaseCreditLine].[ProductID] " &
                                  " LEFT JOIN [ProdAltUOM] AS [ProductUOM] ON [ProductUOM].[ID] = [PurchaseCreditLine].[ProductUOMID] " &
                                  " LEFT JOIN [Param] AS [P_UOM] ON [P_UOM].[ID] = [ProductUOM].[UOMID] " &
-                                 " WHERE [PurchaseCreditLine].[PurchaseCreditID] = " & lPurchaseCreditID & " ORDER BY [PurchaseCreditLine].[LineNumber], [PurchaseCreditLine].[ID] "
-            Dim dtsLines As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+                                 " WHERE [PurchaseCreditLine].[PurchaseCreditID] = @PurchaseCreditID ORDER BY [PurchaseCreditLine].[LineNumber], [PurchaseCreditLine].[ID] "
+            Dim dtsLines As DataSet = typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@PurchaseCreditID", lPurchaseCreditID}})
             If typConnection.dbcConnector.DatasetIsEmpty(dtsLines) = TrueFalseErrorType._Error Then
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 Return Nothing

@@ -16,7 +16,7 @@ Public Class clsPurchaseOrderBulk
     ''' </summary>
     Public Shared Function DeleteOrderLine(ByVal typOrderLine As cls_PurchaseOrderLine, ByVal typConnection As IConnectionVars) As Boolean
         Try
-            Dim dtsOrder As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [OrderTypeID] FROM [PurchaseOrder] WHERE [ID] = " & typOrderLine.PurchaseOrderID)
+            Dim dtsOrder As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [OrderTypeID] FROM [PurchaseOrder] WHERE [ID] = @ID", "Table", New Hashtable From {{"@ID", typOrderLine.PurchaseOrderID}})
             If typConnection.dbcConnector.DatasetIsEmpty(dtsOrder) <> TrueFalseErrorType._False Then Return False
             Dim lOrderTypeID As Long = CLng(Val(dtsOrder.Tables(0).Rows(0)("OrderTypeID").ToString))
             ' The on-order rollback of the whole order, limited to this line.

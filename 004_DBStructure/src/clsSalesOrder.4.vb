@@ -520,10 +520,10 @@ Partial Public Class clsSalesOrder
                                  " , [Product].[WMSProductID], ISNULL([WMS_ProdWH].[BinLocationID], 0) AS [BinLocationID] " &
                                  " FROM [SalesOrderBatchDetail] INNER JOIN [SalesOrderLine] ON [SalesOrderLine].[ID] = [SalesOrderBatchDetail].[SalesOrderLineID] " &
                                  " INNER JOIN [Product] ON [Product].[ID] = [SalesOrderLine].[ProductID] " &
-                                 " LEFT JOIN [WMS_ProdWH] ON [WMS_ProdWH].[ProductID] = [Product].[WMSProductID] AND [WMS_ProdWH].[WarehouseID] = " & typSalesOrder.WarehouseID &
-                                 "      AND [WMS_ProdWH].[PrincipalID] = " & typSalesOrder._WMSPrincipalID &
-                                 " WHERE [SalesOrderLine].[SalesOrderID] = " & typSalesOrder.ID & " AND [SalesOrderBatchDetail].[SOHQtyShipped] <> 0 AND [Product].[WMSProductID] > 0 "
-            Dim dtsBatches As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+                                 " LEFT JOIN [WMS_ProdWH] ON [WMS_ProdWH].[ProductID] = [Product].[WMSProductID] AND [WMS_ProdWH].[WarehouseID] = @WarehouseID" &
+                                 "      AND [WMS_ProdWH].[PrincipalID] = @PrincipalID" &
+                                 " WHERE [SalesOrderLine].[SalesOrderID] = @SalesOrderID AND [SalesOrderBatchDetail].[SOHQtyShipped] <> 0 AND [Product].[WMSProductID] > 0 "
+            Dim dtsBatches As DataSet = typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@WarehouseID", typSalesOrder.WarehouseID}, {"@PrincipalID", typSalesOrder._WMSPrincipalID}, {"@SalesOrderID", typSalesOrder.ID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsBatches)
                 Case TrueFalseErrorType._Error
                     typConnection.chlHandler.Err_Handler(GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)

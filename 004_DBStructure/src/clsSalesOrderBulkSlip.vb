@@ -15,7 +15,7 @@ Public Class clsSalesOrderBulkSlip
     Public Shared Function GetSalesOrderBulkSlip(ByVal lBulkSlipID As Long, ByVal typConnection As IConnectionVars, Optional ByVal bHeaderOnly As Boolean = False) As cls_SalesOrderBulkSlip
         Dim typSlip As New cls_SalesOrderBulkSlip With {.DeliveryRuns = New List(Of cls_SalesOrderBulkSlipDelivRun)}
         Try
-            Dim dtsSlip As DataSet = typConnection.dbcConnector.GetDataSet("SELECT * FROM [SalesOrderBulkSlip] WHERE [ID] = " & lBulkSlipID)
+            Dim dtsSlip As DataSet = typConnection.dbcConnector.GetDataSet("SELECT * FROM [SalesOrderBulkSlip] WHERE [ID] = @ID", "Table", New Hashtable From {{"@ID", lBulkSlipID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsSlip)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
@@ -47,7 +47,7 @@ Public Class clsSalesOrderBulkSlip
             If Not bHeaderOnly Then
                 Dim dtsRuns As DataSet = typConnection.dbcConnector.GetDataSet("SELECT [SalesOrderBulkSlipDelivRun].[ID], [SalesOrderBulkSlipDelivRun].[DeliveryRunID], [DeliveryRun].[Code] " &
                                                                                " FROM [SalesOrderBulkSlipDelivRun] LEFT JOIN [DeliveryRun] ON [DeliveryRun].[ID] = [SalesOrderBulkSlipDelivRun].[DeliveryRunID] " &
-                                                                               " WHERE [SalesOrderBulkSlipDelivRun].[SalesOrderBulkSlipID] = " & typSlip.ID & " ORDER BY [DeliveryRun].[Code] ")
+                                                                               " WHERE [SalesOrderBulkSlipDelivRun].[SalesOrderBulkSlipID] = @SlipID ORDER BY [DeliveryRun].[Code] ", "Table", New Hashtable From {{"@SlipID", typSlip.ID}})
                 If typConnection.dbcConnector.DatasetIsEmpty(dtsRuns) = TrueFalseErrorType.False Then
                     Dim lstCodes As New List(Of String)
                     For Each rowRun As DataRow In dtsRuns.Tables(0).Rows

@@ -77,7 +77,7 @@ Public Class clsServiceCharge
             End With
             If bOK Then
                 typCharge.ID = typConnection.dbcConnector.Identity
-                Dim dtsNumber As DataSet = typConnection.dbcConnector.GetDataSet("SELECT [ServiceChargeNo] FROM [WMS_ServiceCharge] WHERE [ID] = " & typCharge.ID)
+                Dim dtsNumber As DataSet = typConnection.dbcConnector.GetDataSet("SELECT [ServiceChargeNo] FROM [WMS_ServiceCharge] WHERE [ID] = @ID", "Table", New Hashtable From {{"@ID", typCharge.ID}})
                 If typConnection.dbcConnector.DatasetIsEmpty(dtsNumber) = TrueFalseErrorType.False Then typCharge.ServiceChargeNo = dtsNumber.Tables(0).Rows(0).Item(0).ToString
                 bOK = clsServiceChargeLine.SaveLines(typCharge, typConnection)
             End If

@@ -12,7 +12,7 @@ Public Class clsStockNotes
     Public Shared Function GetWMS_StockNotes(ByVal lStockNotesID As Long, ByVal typConnection As IConnectionVars) As cls_WMS_StockNotes
         Dim typNotes As New cls_WMS_StockNotes
         Try
-            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet("SELECT [ID], [Notes] FROM [WMS_StockNotes] WHERE [ID] = " & lStockNotesID)
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet("SELECT [ID], [Notes] FROM [WMS_StockNotes] WHERE [ID] = @ID", "Table", New Hashtable From {{"@ID", lStockNotesID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType._Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

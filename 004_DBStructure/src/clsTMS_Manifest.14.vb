@@ -493,9 +493,11 @@ Partial Public Class clsTMS_Manifest
     Public Shared Function GetCurrentPlanningRecordDataRow(ByVal sBarcode As String, ByVal iDepotID As Long, ByVal typConnectionVars As IConnectionVars,
                                                            Optional ByVal bAnyLocationType As Boolean = False, Optional ByVal bAnyDepot As Boolean = False) As DataRow
         Dim sLocation As String = ""
-        If Not bAnyLocationType Then sLocation &= " AND P.[LocationReferenceTypeID] = " & clsParamVar.GetID(typConnectionVars, "TRACKING_LOCATION", CInt(e_LocationReferenceType.Depot), ReturnTypes.NumField1, False)
-        If Not bAnyDepot Then sLocation &= " AND P.[LocationReferenceID] = " & iDepotID
-        Return GetPlanningRecordDataRow(sBarcode, 0, sLocation, typConnectionVars)
+        Dim htParameters As New Hashtable From {{"@LocationID", iDepotID}}
+        If Not bAnyLocationType Then htParameters.Add("@LocationTypeID", clsParamVar.GetID(typConnectionVars, "TRACKING_LOCATION", CInt(e_LocationReferenceType.Depot), ReturnTypes.NumField1, False))
+        If Not bAnyLocationType Then sLocation &= " AND P.[LocationReferenceTypeID] = @LocationTypeID"
+        If Not bAnyDepot Then sLocation &= " AND P.[LocationReferenceID] = @LocationID"
+        Return GetPlanningRecordDataRow(sBarcode, 0, sLocation, typConnectionVars, htParameters)
     End Function
 
     ''' <summary>
@@ -503,8 +505,8 @@ Partial Public Class clsTMS_Manifest
     ''' this barcode, or of the unsplit consignment with this number; Nothing when none.
     ''' </summary>
     Public Shared Function GetCurrentManifestLinePlanningRecord(ByVal sBarcode As String, ByVal lManifestID As Long, ByVal typConnection As IConnectionVars) As DataRow
-        Return GetPlanningRecordDataRow(sBarcode, 0, " AND P.[LocationReferenceTypeID] = " & clsParamVar.GetID(typConnection, "TRACKING_LOCATION", CInt(e_LocationReferenceType.Manifest), ReturnTypes.NumField1, False) &
-                                                     " AND P.[LocationReferenceID] = " & lManifestID, typConnection)
+        Return GetPlanningRecordDataRow(sBarcode, 0, " AND P.[LocationReferenceTypeID] = @LocationTypeID AND P.[LocationReferenceID] = @LocationID", typConnection,
+                                        New Hashtable From {{"@LocationTypeID", clsParamVar.GetID(typConnection, "TRACKING_LOCATION", CInt(e_LocationReferenceType.Manifest), ReturnTypes.NumField1, False)}, {"@LocationID", lManifestID}})
     End Function
 
     ''' <summary>
@@ -512,8 +514,8 @@ Partial Public Class clsTMS_Manifest
     ''' package ID is given.
     ''' </summary>
     Public Shared Function GetManifestLineDataRow(ByVal sBarcode As String, ByVal lManifestID As Long, ByVal typConnection As IConnectionVars, ByVal lTransportPackageID As Long) As DataRow
-        Return GetPlanningRecordDataRow(sBarcode, lTransportPackageID, " AND P.[LocationReferenceTypeID] = " & clsParamVar.GetID(typConnection, "TRACKING_LOCATION", CInt(e_LocationReferenceType.Manifest), ReturnTypes.NumField1, False) &
-                                                                         " AND P.[LocationReferenceID] = " & lManifestID, typConnection)
+        Return GetPlanningRecordDataRow(sBarcode, lTransportPackageID, " AND P.[LocationReferenceTypeID] = @LocationTypeID AND P.[LocationReferenceID] = @LocationID", typConnection,
+                                        New Hashtable From {{"@LocationTypeID", clsParamVar.GetID(typConnection, "TRACKING_LOCATION", CInt(e_LocationReferenceType.Manifest), ReturnTypes.NumField1, False)}, {"@LocationID", lManifestID}})
     End Function
 
     ''' <summary>
@@ -522,29 +524,30 @@ Partial Public Class clsTMS_Manifest
     ''' </summary>
     Public Shared Function GetCurrentTransportPackagePlanningID(ByVal lTransportPackageID As Long, ByVal lDepotID As Long, ByVal typConnection As IConnectionVars) As DataRow
         Dim sSQL As String = "SELECT TOP 1 P.[ID] AS [CurrentPlanningID], P.[ConsignmentID], P.[CNItemLineID], P.[LocationReferenceTypeID], P.[LocationReferenceID], P.[TransportPackageID], 0 AS [FreightTypeID] " &
-                             " FROM [TMS_ConsignmentPlanning] AS P WHERE P.[ConsignmentID] = 0 AND P.[TransportPackageID] = " & lTransportPackageID &
-                             " AND P.[InActualFlag] = 1 AND P.[OutActualFlag] = 0 AND P.[LocationReferenceID] = " & lDepotID & " ORDER BY P.[ID] DESC"
-        Return GetFirstRow(sSQL, typConnection)
+                             " FROM [TMS_ConsignmentPlanning] AS P WHERE P.[ConsignmentID] = 0 AND P.[TransportPackageID] = @TransportPackageID" &
+                             " AND P.[InActualFlag] = 1 AND P.[OutActualFlag] = 0 AND P.[LocationReferenceID] = @DepotID ORDER BY P.[ID] DESC"
+        Return GetFirstRow(sSQL, typConnection, New Hashtable From {{"@TransportPackageID", lTransportPackageID}, {"@DepotID", lDepotID}})
     End Function
 
-    Private Shared Function GetPlanningRecordDataRow(ByVal sBarcode As String, ByVal lTransportPackageID As Long, ByVal sLocation As String, ByVal typConnection As IConnectionVars) As DataRow
+    Private Shared Function GetPlanningRecordDataRow(ByVal sBarcode As String, ByVal lTransportPackageID As Long, ByVal sLocation As String, ByVal typConnection As IConnectionVars, ByVal htParameters As Hashtable) As DataRow
         Dim sMatch As String
         If lTransportPackageID > 0 Then
-            sMatch = " P.[CNItemLineID] IN (SELECT [CNItemLineID] FROM [TMS_TransportPackageLine] WHERE [TransportPackageID] = " & lTransportPackageID & ")"
+            sMatch = " P.[CNItemLineID] IN (SELECT [CNItemLineID] FROM [TMS_TransportPackageLine] WHERE [TransportPackageID] = @TransportPackageID)"
+            htParameters.Add("@TransportPackageID", lTransportPackageID)
         Else
-            Dim sBarcodeSQL As String = typConnection.dbcConnector.Str2SQL(If(sBarcode, ""))
-            sMatch = " ((P.[CNItemLineID] > 0 AND I.[Barcode] = " & sBarcodeSQL & ") OR (P.[CNItemLineID] = 0 AND CN.[Consignment_Number] = " & sBarcodeSQL & "))"
+            htParameters.Add("@Barcode", If(sBarcode, ""))
+            sMatch = " ((P.[CNItemLineID] > 0 AND I.[Barcode] = @Barcode) OR (P.[CNItemLineID] = 0 AND CN.[Consignment_Number] = @Barcode))"
         End If
         Dim sSQL As String = "SELECT TOP 1 P.[ID] AS [CurrentPlanningID], P.[ConsignmentID], P.[CNItemLineID], P.[LocationReferenceTypeID], P.[LocationReferenceID], P.[TransportPackageID], CN.[FreightTypeID] " &
                              " FROM [TMS_ConsignmentPlanning] AS P INNER JOIN [TMS_Consignment] AS CN ON CN.[ID] = P.[ConsignmentID] " &
                              " LEFT JOIN [TMS_CNItemLine] AS I ON I.[ID] = P.[CNItemLineID] " &
                              " WHERE P.[InActualFlag] = 1 AND P.[OutActualFlag] = 0 AND " & sMatch & sLocation & " ORDER BY P.[ID] DESC"
-        Return GetFirstRow(sSQL, typConnection)
+        Return GetFirstRow(sSQL, typConnection, htParameters)
     End Function
 
-    Private Shared Function GetFirstRow(ByVal sSQL As String, ByVal typConnection As IConnectionVars) As DataRow
+    Private Shared Function GetFirstRow(ByVal sSQL As String, ByVal typConnection As IConnectionVars, ByVal htParameters As Hashtable) As DataRow
         Try
-            Dim dtsRows As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+            Dim dtsRows As DataSet = typConnection.dbcConnector.GetDataSet(sSQL, "Table", htParameters)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsRows)
                 Case TrueFalseErrorType.False
                     Return dtsRows.Tables(0).Rows(0)
@@ -610,12 +613,12 @@ Partial Public Class clsTMS_Manifest
     ''' Queues for repricing the consolidated-priced consignments on the manifest.
     ''' </summary>
     Public Shared Function RePriceConsolidatedConsignments(ByVal lManifestID As Long, ByVal typConnection As IConnectionVars) As Boolean
-        Return QueueConsolidatedForReprice(" WHERE CN.[ID] IN (SELECT [ConsignmentID] FROM [TMS_ManifestLine] WHERE [ManifestID] = " & lManifestID & ")", typConnection)
+        Return QueueConsolidatedForReprice(" WHERE CN.[ID] IN (SELECT [ConsignmentID] FROM [TMS_ManifestLine] WHERE [ManifestID] = @ManifestID)", typConnection, New Hashtable From {{"@ManifestID", lManifestID}})
     End Function
 
-    Private Shared Function QueueConsolidatedForReprice(ByVal sWhere As String, ByVal typConnection As IConnectionVars) As Boolean
+    Private Shared Function QueueConsolidatedForReprice(ByVal sWhere As String, ByVal typConnection As IConnectionVars, Optional ByVal htParameters As Hashtable = Nothing) As Boolean
         Try
-            Dim dtsConsignments As DataSet = typConnection.dbcConnector.GetDataSet("SELECT DISTINCT CN.[ID] FROM [TMS_Consignment] AS CN " & sWhere & " AND CN.[ConsolidatedPricingFlag] = 1")
+            Dim dtsConsignments As DataSet = typConnection.dbcConnector.GetDataSet("SELECT DISTINCT CN.[ID] FROM [TMS_Consignment] AS CN " & sWhere & " AND CN.[ConsolidatedPricingFlag] = 1", "Table", htParameters)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsConsignments)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
@@ -781,31 +784,34 @@ Partial Public Class clsTMS_Manifest
     ''' GetOutstandingPackageManifestLines returns.
     ''' </summary>
     Private Shared Function GetManifestLinesForBarcode(ByVal lManifestID As Long, ByVal sBarcode As String, ByVal typConnection As IConnectionVars, ByVal lTransportPackageID As Long) As DataView
-        Return GetManifestLinesView(" WHERE ManifestLine.ManifestID = " & lManifestID & " AND " & BarcodeMatch(sBarcode, lTransportPackageID, typConnection), typConnection)
+        Dim htParameters As New Hashtable From {{"@ManifestID", lManifestID}}
+        Return GetManifestLinesView(" WHERE ManifestLine.ManifestID = @ManifestID AND " & BarcodeMatch(sBarcode, lTransportPackageID, typConnection, htParameters), typConnection, htParameters)
     End Function
 
     ''' <summary>
     ''' The open (not completed, not undelivered) manifest lines of the barcode on any manifest.
     ''' </summary>
     Private Shared Function GetOutstandingManifestLines(ByVal sBarcode As String, ByVal typConnection As IConnectionVars) As DataView
-        Return GetManifestLinesView(" WHERE " & BarcodeMatch(sBarcode, 0, typConnection) &
-                                    " AND ManifestLine.LineStatusID NOT IN (" & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.Completed) &
-                                    ", " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.NotDelivered) & ")", typConnection)
+        Dim htParameters As New Hashtable From {{"@CompletedID", clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.Completed)},
+                                                {"@NotDeliveredID", clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.NotDelivered)}}
+        Return GetManifestLinesView(" WHERE " & BarcodeMatch(sBarcode, 0, typConnection, htParameters) &
+                                    " AND ManifestLine.LineStatusID NOT IN (@CompletedID, @NotDeliveredID)", typConnection, htParameters)
     End Function
 
-    Private Shared Function BarcodeMatch(ByVal sBarcode As String, ByVal lTransportPackageID As Long, ByVal typConnection As IConnectionVars) As String
-        If lTransportPackageID > 0 Then Return " ManifestLine.TransportPackageID = " & lTransportPackageID
-        Dim sBarcodeSQL As String = typConnection.dbcConnector.Str2SQL(If(sBarcode, ""))
-        Return " ((ManifestLine.CNItemLineID > 0 AND ManifestLine.CNItemLineID IN (SELECT ID FROM TMS_CNItemLine WHERE Barcode = " & sBarcodeSQL & "))" &
-               "  OR (ManifestLine.CNItemLineID = 0 AND ManifestLine.ConsignmentID IN (SELECT ID FROM TMS_Consignment WHERE Consignment_Number = " & sBarcodeSQL & ")))"
+    Private Shared Function BarcodeMatch(ByVal sBarcode As String, ByVal lTransportPackageID As Long, ByVal typConnection As IConnectionVars, ByVal htParameters As Hashtable) As String
+        htParameters("@TransportPackageID") = lTransportPackageID
+        If lTransportPackageID > 0 Then Return " ManifestLine.TransportPackageID = @TransportPackageID"
+        htParameters("@Barcode") = If(sBarcode, "")
+        Return " ((ManifestLine.CNItemLineID > 0 AND ManifestLine.CNItemLineID IN (SELECT ID FROM TMS_CNItemLine WHERE Barcode = @Barcode))" &
+               "  OR (ManifestLine.CNItemLineID = 0 AND ManifestLine.ConsignmentID IN (SELECT ID FROM TMS_Consignment WHERE Consignment_Number = @Barcode)))"
     End Function
 
-    Private Shared Function GetManifestLinesView(ByVal sWhere As String, ByVal typConnection As IConnectionVars) As DataView
+    Private Shared Function GetManifestLinesView(ByVal sWhere As String, ByVal typConnection As IConnectionVars, ByVal htParameters As Hashtable) As DataView
         Try
             Dim sSQL As String = "SELECT ManifestLine.PrevPlanningID AS CurrentPlanningID, ManifestLine.NextPlanningID, ManifestID, CNItemLineID, LineStatusID AS StatusID " &
                                  ", ManifestLine.ID AS ManifestLineID, ManifestLine.ManifestType, TMS_Manifest.FromDepotID, TMS_Manifest.ToDepotID, ManifestLine.ConsignmentID, ManifestLine.TransportPackageID " &
                                  " FROM TMS_ManifestLine AS ManifestLine LEFT JOIN TMS_Manifest ON TMS_Manifest.ID = ManifestLine.ManifestID " & sWhere & " ORDER BY ManifestLine.ID"
-            Dim dsData As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+            Dim dsData As DataSet = typConnection.dbcConnector.GetDataSet(sSQL, "Table", htParameters)
             If typConnection.dbcConnector.DatasetIsEmpty(dsData) = TrueFalseErrorType.Error Then
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
                 Return Nothing
@@ -833,7 +839,7 @@ Partial Public Class clsTMS_Manifest
             Dim typTracking As New clsTrackingParams(typConnection)
             Dim bIsInTransit As Boolean = clsParamVar.GetEnum(typConnection, "MANIFEST_STATUS", typManifest.StatusID, ReturnTypes.NumField1, False) = e_ManifestStatus.InTransit
             Dim bIsRemove As Boolean = CInt(rowManifestQueue("UpdateType")) = e_ManifestQueueAction.RejectConsFromManifest
-            Dim dsScanLog As DataSet = typConnection.dbcConnector.GetDataSet(clsBarcodeScanLog.GetSQL_BarcodeScanLog(typConnection, "WHERE ManifestQueueID = " & rowManifestQueue("ID")))
+            Dim dsScanLog As DataSet = typConnection.dbcConnector.GetDataSet(clsBarcodeScanLog.GetSQL_BarcodeScanLog(typConnection, "WHERE ManifestQueueID = @ManifestQueueID"), "Table", New Hashtable From {{"@ManifestQueueID", rowManifestQueue("ID")}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dsScanLog)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
@@ -880,8 +886,8 @@ Partial Public Class clsTMS_Manifest
             Dim sSQL As String = "SELECT DISTINCT CN.ID FROM BarcodeScanLog AS BSL " &
                                  " INNER JOIN TMS_Consignment AS CN ON CN.Consignment_Number = BSL.Barcode " &
                                  "   OR CN.ID IN (SELECT L.ConsignmentID FROM TMS_CNItemLine AS I INNER JOIN TMS_ConsignmentLine AS L ON L.ID = I.ConsignmentLineID WHERE I.Barcode = BSL.Barcode) " &
-                                 " WHERE BSL.ManifestQueueID = " & CLng(rowManifestQueue("ID")) & " AND CN.PhysicalStatusID = " & lDraftID
-            Dim dtsDrafts As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+                                 " WHERE BSL.ManifestQueueID = @ManifestQueueID AND CN.PhysicalStatusID = @DraftID"
+            Dim dtsDrafts As DataSet = typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@ManifestQueueID", CLng(rowManifestQueue("ID"))}, {"@DraftID", lDraftID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDrafts)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
@@ -923,7 +929,8 @@ Partial Public Class clsTMS_Manifest
         Try
             Dim lInTransitID As Long = clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", CInt(eConsignOperStatus.InTransit), ReturnTypes.NumField1, False)
             Dim dtsConsignments As DataSet = typConnection.dbcConnector.GetDataSet("SELECT DISTINCT CN.ID FROM TMS_Consignment AS CN INNER JOIN TMS_ManifestLine AS ML ON ML.ConsignmentID = CN.ID " &
-                                                                                  " WHERE ML.ManifestID = " & lManifestID & " AND CN.Forwarding_OnforwarderID > 0 AND CN.PhysicalStatusID = " & lInTransitID)
+                                                                                  " WHERE ML.ManifestID = @ManifestID AND CN.Forwarding_OnforwarderID > 0 AND CN.PhysicalStatusID = @InTransitID", "Table",
+                                                                                  New Hashtable From {{"@ManifestID", lManifestID}, {"@InTransitID", lInTransitID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsConsignments)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
@@ -945,8 +952,9 @@ Partial Public Class clsTMS_Manifest
     ''' consignment's number), latest first, with the manifest's depots.
     ''' </summary>
     Public Shared Function GetDeliveredConsignmentsForBarcode(ByVal sBarcode As String, ByVal typConnection As IConnectionVars) As DataView
-        Dim dtvLines As DataView = GetManifestLinesView(" WHERE " & BarcodeMatch(sBarcode, 0, typConnection) &
-                                                        " AND ManifestLine.LineStatusID = " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", CInt(e_TrackingStatus.Delivered), ReturnTypes.NumField1, False), typConnection)
+        Dim htParameters As New Hashtable From {{"@DeliveredID", clsParamVar.GetID(typConnection, "TRACKING_STATUS", CInt(e_TrackingStatus.Delivered), ReturnTypes.NumField1, False)}}
+        Dim dtvLines As DataView = GetManifestLinesView(" WHERE " & BarcodeMatch(sBarcode, 0, typConnection, htParameters) &
+                                                        " AND ManifestLine.LineStatusID = @DeliveredID", typConnection, htParameters)
         If dtvLines IsNot Nothing Then dtvLines.Sort = "ManifestLineID DESC"
         Return dtvLines
     End Function

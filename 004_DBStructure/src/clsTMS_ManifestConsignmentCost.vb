@@ -10,7 +10,7 @@ Public Class clsTMS_ManifestConsignmentCost
     Public Shared Function GetTMS_ManifestConsignmentCost(ByVal lID As Long, ByVal typConnection As IConnectionVars) As cls_TMS_ManifestConsignmentCost
         Dim typCost As New cls_TMS_ManifestConsignmentCost
         Try
-            Dim dtsCost As DataSet = typConnection.dbcConnector.GetDataSet("SELECT * FROM [TMS_ManifestConsignmentCost] WHERE [ID] = " & lID)
+            Dim dtsCost As DataSet = typConnection.dbcConnector.GetDataSet("SELECT * FROM [TMS_ManifestConsignmentCost] WHERE [ID] = @ID", "Table", New Hashtable From {{"@ID", lID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsCost)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

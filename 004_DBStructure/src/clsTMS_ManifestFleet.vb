@@ -17,7 +17,7 @@ Public Class clsTMS_ManifestFleet
     Public Shared Function GetManifestFleets(ByVal lManifestID As Long, ByVal typConnection As IConnectionVars) As List(Of cls_TMS_ManifestFleet)
         Dim lstFleet As New List(Of cls_TMS_ManifestFleet)
         Try
-            Dim dtsFleet As DataSet = typConnection.dbcConnector.GetDataSet("SELECT [FleetID] FROM [TMS_ManifestFleet] WHERE [ManifestID] = " & lManifestID & " ORDER BY [ID]")
+            Dim dtsFleet As DataSet = typConnection.dbcConnector.GetDataSet("SELECT [FleetID] FROM [TMS_ManifestFleet] WHERE [ManifestID] = @ManifestID ORDER BY [ID]", "Table", New Hashtable From {{"@ManifestID", lManifestID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsFleet)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

@@ -23,10 +23,10 @@ Public Class clsUnavailableDates
     ''' <summary>
     ''' The unavailable dates matching sCondition, grouped by day; an empty dictionary on an error.
     ''' </summary>
-    Public Shared Function Get_AllUnavailableDates(ByVal typConnection As IConnectionVars, Optional ByVal sCondition As String = "") As SortedDictionary(Of DateTime, List(Of cls_UnavailableDates))
+    Public Shared Function Get_AllUnavailableDates(ByVal typConnection As IConnectionVars, Optional ByVal sCondition As String = "", Optional ByVal htParameters As Hashtable = Nothing) As SortedDictionary(Of DateTime, List(Of cls_UnavailableDates))
         Dim sdDates As New SortedDictionary(Of DateTime, List(Of cls_UnavailableDates))
         Try
-            Dim dtsDates As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_UnavailableDates(typConnection, sCondition))
+            Dim dtsDates As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_UnavailableDates(typConnection, sCondition), "Table", htParameters)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDates)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
@@ -67,9 +67,10 @@ Public Class clsUnavailableDates
     ''' </summary>
     Public Shared Function GetUnavailableStatus_ByDate(ByVal typUnAvail As cls_UnavailableDates, ByVal typConnection As IConnectionVars, ByVal bIncludeAllWarehouses As Boolean) As cls_UnavailableDates
         Try
-            Dim sWarehouses As String = If(bIncludeAllWarehouses, "0, " & typUnAvail.WarehouseID, CStr(typUnAvail.WarehouseID))
+            Dim sWarehouses As String = If(bIncludeAllWarehouses, "0, @WarehouseID", "@WarehouseID")
             Dim sdDates = Get_AllUnavailableDates(typConnection, " WHERE [Active] = 1 AND [WarehouseID] IN (" & sWarehouses & ")" &
-                                                                 " AND DATEADD(dd, 0, DATEDIFF(dd, 0, [DateDayUnavail])) = " & typConnection.dbcConnector.Date2SQL(typUnAvail.DateDayUnavail.Date))
+                                                                 " AND DATEADD(dd, 0, DATEDIFF(dd, 0, [DateDayUnavail])) = @Date",
+                                                  New Hashtable From {{"@WarehouseID", typUnAvail.WarehouseID}, {"@Date", If(typUnAvail.DateDayUnavail.Year > 1900, CObj(typUnAvail.DateDayUnavail.Date), DBNull.Value)}})
             typUnAvail.UnavailReasonID = If(sdDates.Count > 0, sdDates.First.Value(0).UnavailReasonID, 0)
             Return typUnAvail
         Catch ex As Exception
@@ -84,7 +85,8 @@ Public Class clsUnavailableDates
     Public Shared Function GetAllAvailableDays(ByVal year As Integer, ByVal month As Integer, ByVal connector As IConnectionVars) As List(Of Date)
         Dim dtFirst As New Date(year, month, 1)
         Dim sdDates = Get_AllUnavailableDates(connector, " WHERE [Active] = 1 AND [WarehouseID] = 0 AND [TypeID] = " & CInt(eUnavailableDateTypes.Unavailable) &
-                                                         " AND [DateDayUnavail] >= " & connector.dbcConnector.Date2SQL(dtFirst) & " AND [DateDayUnavail] < " & connector.dbcConnector.Date2SQL(dtFirst.AddMonths(1)))
+                                                         " AND [DateDayUnavail] >= @From AND [DateDayUnavail] < @To",
+                                      New Hashtable From {{"@From", If(dtFirst.Year > 1900, CObj(dtFirst), DBNull.Value)}, {"@To", If(dtFirst.AddMonths(1).Year > 1900, CObj(dtFirst.AddMonths(1)), DBNull.Value)}})
         Return Enumerable.Range(0, Date.DaysInMonth(year, month)).Select(Function(i) dtFirst.AddDays(i)).Where(Function(d) Not sdDates.ContainsKey(d)).ToList
     End Function
 
@@ -94,10 +96,11 @@ Public Class clsUnavailableDates
     ''' </summary>
     Public Shared Function Get_UnavailableDateCount(ByVal dtDate As Date, ByVal eType As e_UnavailableDateType, ByVal lSenderDepotID As Long, ByVal lReceiverDepotID As Long,
                                                     ByVal lDebtorID As Long, ByVal lSenderReceiverID As Long, ByVal typConnection As IConnectionVars) As Integer
-        Dim sCondition As String = " WHERE [Active] = 1 AND [WarehouseID] IN (0, " & lSenderDepotID & ", " & lReceiverDepotID & ")" &
-                                   " AND DATEADD(dd, 0, DATEDIFF(dd, 0, [DateDayUnavail])) = " & typConnection.dbcConnector.Date2SQL(dtDate.Date)
-        If eType <> e_UnavailableDateType.AllDefinedUnavailableDates Then sCondition &= " AND [TypeID] = " & CInt(eType)
-        Return Get_AllUnavailableDates(typConnection, sCondition).Sum(Function(x) x.Value.Count)
+        Dim sCondition As String = " WHERE [Active] = 1 AND [WarehouseID] IN (0, @SenderDepotID, @ReceiverDepotID)" &
+                                   " AND DATEADD(dd, 0, DATEDIFF(dd, 0, [DateDayUnavail])) = @Date"
+        If eType <> e_UnavailableDateType.AllDefinedUnavailableDates Then sCondition &= " AND [TypeID] = @TypeID"
+        Return Get_AllUnavailableDates(typConnection, sCondition, New Hashtable From {{"@SenderDepotID", lSenderDepotID}, {"@ReceiverDepotID", lReceiverDepotID},
+                                                                                       {"@Date", If(dtDate.Year > 1900, CObj(dtDate.Date), DBNull.Value)}, {"@TypeID", CInt(eType)}}).Sum(Function(x) x.Value.Count)
     End Function
 
 End Class

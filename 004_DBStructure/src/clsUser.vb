@@ -77,12 +77,12 @@ Public Class clsUser
     End Function
 
     ''' <summary>The first user sSearchClause (a WHERE clause) finds; an empty cls_User when none.</summary>
-    Public Shared Function GetUser(ByVal sSearchClause As String, ByVal typConnection As IConnectionVars) As cls_User
-        Return Populate_User(typConnection.dbcConnector.GetDataSet(GetSQL_User(typConnection, sSearchClause)), typConnection, 0)
+    Public Shared Function GetUser(ByVal sSearchClause As String, ByVal typConnection As IConnectionVars, Optional ByVal htParameters As Hashtable = Nothing) As cls_User
+        Return Populate_User(typConnection.dbcConnector.GetDataSet(GetSQL_User(typConnection, sSearchClause), "Table", htParameters), typConnection, 0)
     End Function
 
     Public Shared Function GetUser(ByVal lUserID As Long, ByVal typConnection As IConnectionVars) As cls_User
-        Return GetUser(" WHERE [ID] = " & lUserID, typConnection)
+        Return GetUser(" WHERE [ID] = @ID", typConnection, New Hashtable From {{"@ID", lUserID}})
     End Function
 
     Public Shared Function GetUserUName(ByVal lUserID As Long, ByVal typConnection As IConnectionVars) As String

@@ -12,9 +12,9 @@ Public Class clsVehicleType
         Try
             Dim sSQL As String = "SELECT VT.*, " & typConnection.chlHandler.GenerateMLFieldStatement("Code", "VT", "VT_ML", "MLCode") &
                                  " ISNULL([VT_ML].[Description], [VT].[Description]) AS [MLDescription] FROM [TMS_VehicleType] AS VT " &
-                                 " LEFT JOIN [TMS_VehicleType_ML] AS VT_ML ON VT_ML.[VehicleTypeID] = VT.[ID] AND VT_ML.[LanguageID] = " & sysInfo.CurrentLanguageID &
-                                 " WHERE VT.[ID] = " & lVehicleTypeID
-            Dim dtsTypes As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+                                 " LEFT JOIN [TMS_VehicleType_ML] AS VT_ML ON VT_ML.[VehicleTypeID] = VT.[ID] AND VT_ML.[LanguageID] = @LanguageID" &
+                                 " WHERE VT.[ID] = @ID"
+            Dim dtsTypes As DataSet = typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@LanguageID", sysInfo.CurrentLanguageID}, {"@ID", lVehicleTypeID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsTypes)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

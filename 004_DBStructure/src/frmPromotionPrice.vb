@@ -1332,11 +1332,11 @@ Partial Public Class frmPromotionPrice
 			Dim typPromotionPrice As LANTAVIA.Entities.cls_PromotionPrice = clsPromotionPrice.GetPromotionPrice(txtCode.ID, _typConnection)
 			typPromotionPrice.Products = clsPromotionPriceProduct.GetPromotionProducts(txtCode.ID, _typConnection)
 			typPromotionPrice.AltProducts = clsPromotionPriceAltProduct.GetPromotionAltProducts(txtCode.ID, _typConnection)
-			Dim dvLines As DataView = _typConnection.dbcConnector.GetDataView(clsPromotionPriceCustomer.GetSQL_PromotionPriceCustomer(_typConnection, " WHERE PromotionPriceID = " & txtCode.ID))
+			Dim dvLines As DataView = _typConnection.dbcConnector.GetDataView(clsPromotionPriceCustomer.GetSQL_PromotionPriceCustomer(_typConnection, " WHERE PromotionPriceID = @PromotionPriceID"), New Hashtable From {{"@PromotionPriceID", txtCode.ID}})
 			For iRow As Integer = 0 To If(dvLines Is Nothing, 0, dvLines.Count) - 1
 				typPromotionPrice.Customers.Add(clsPromotionPriceCustomer.Populate_PromotionPriceCustomer(dvLines, iRow, _typConnection))
 			Next
-			dvLines = _typConnection.dbcConnector.GetDataView(clsPromotionPriceCustExclusion.GetSQL_PromotionPriceCustExclusion(_typConnection, " WHERE PromotionPriceID = " & txtCode.ID))
+			dvLines = _typConnection.dbcConnector.GetDataView(clsPromotionPriceCustExclusion.GetSQL_PromotionPriceCustExclusion(_typConnection, " WHERE PromotionPriceID = @PromotionPriceID"), New Hashtable From {{"@PromotionPriceID", txtCode.ID}})
 			For iRow As Integer = 0 To If(dvLines Is Nothing, 0, dvLines.Count) - 1
 				typPromotionPrice.CustExclusions.Add(clsPromotionPriceCustExclusion.Populate_PromotionPriceCustExclusion(dvLines, iRow, _typConnection))
 			Next
