@@ -19,7 +19,7 @@ Public Class clsBinUsage
     Public Shared Function BinCapacityAvailableAsQty(ByVal lBinLocationID As Long, ByVal lProductID As Long, ByVal typConnection As IConnectionVars,
                                                      Optional ByVal typProdUOM As cls_ProdAltUOM = Nothing) As Decimal
         Try
-            Dim dtsBin As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [Height], [Length], [Width], [Weight], [VolumeUse], [WeightUse] FROM [WMS_BinLocation] WHERE [ID] = " & lBinLocationID)
+            Dim dtsBin As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [Height], [Length], [Width], [Weight], [VolumeUse], [WeightUse] FROM [WMS_BinLocation] WHERE [ID] = @ID", "Table", New Hashtable From {{"@ID", lBinLocationID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsBin)
                 Case TrueFalseErrorType._Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

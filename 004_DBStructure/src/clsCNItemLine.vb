@@ -7,7 +7,7 @@ Public Class clsCNItemLine
 #Region "Get"
 
     Public Shared Function GetTMS_CNItemLine(ByVal lCNItemLineID As Long, ByVal typConnection As IConnectionVars) As cls_TMS_CNItemLine
-        Dim lstLines As List(Of cls_TMS_CNItemLine) = GetTMS_CNItemLineList(" WHERE [ID] = " & lCNItemLineID, typConnection)
+        Dim lstLines As List(Of cls_TMS_CNItemLine) = GetTMS_CNItemLineList(" WHERE [ID] = @ID", typConnection, New Hashtable From {{"@ID", lCNItemLineID}})
         If lstLines.Count > 0 Then Return lstLines(0)
         Return New cls_TMS_CNItemLine
     End Function
@@ -15,10 +15,10 @@ Public Class clsCNItemLine
     ''' <summary>
     ''' The item lines matching sWhere (a complete clause with its own WHERE), in item number order.
     ''' </summary>
-    Public Shared Function GetTMS_CNItemLineList(ByVal sWhere As String, ByVal typConnection As IConnectionVars) As List(Of cls_TMS_CNItemLine)
+    Public Shared Function GetTMS_CNItemLineList(ByVal sWhere As String, ByVal typConnection As IConnectionVars, Optional ByVal htParameters As Hashtable = Nothing) As List(Of cls_TMS_CNItemLine)
         Dim lstLines As New List(Of cls_TMS_CNItemLine)
         Try
-            Dim dtsLines As DataSet = typConnection.dbcConnector.GetDataSet("SELECT * FROM [TMS_CNItemLine] " & sWhere & " ORDER BY [ItemNo], [ID]")
+            Dim dtsLines As DataSet = typConnection.dbcConnector.GetDataSet("SELECT * FROM [TMS_CNItemLine] " & sWhere & " ORDER BY [ItemNo], [ID]", "Table", htParameters)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsLines)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
@@ -69,8 +69,8 @@ Public Class clsCNItemLine
     Public Shared Function GetConsignmentItems(ByVal lConsignmentID As Long, ByVal typConnection As IConnectionVars) As DataView
         Try
             Dim sSQL As String = "SELECT I.* FROM [TMS_CNItemLine] AS I INNER JOIN [TMS_ConsignmentLine] AS L ON L.[ID] = I.[ConsignmentLineID] " &
-                                 " WHERE L.[ConsignmentID] = " & lConsignmentID & " ORDER BY I.[ItemNo], I.[ID]"
-            Dim dtsItems As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+                                 " WHERE L.[ConsignmentID] = @ConsignmentID ORDER BY I.[ItemNo], I.[ID]"
+            Dim dtsItems As DataSet = typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@ConsignmentID", lConsignmentID}})
             If typConnection.dbcConnector.DatasetIsEmpty(dtsItems) = TrueFalseErrorType.Error Then
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 Return New DataView(New DataTable)
@@ -87,7 +87,7 @@ Public Class clsCNItemLine
     ''' </summary>
     Public Shared Function GetMaxItemNo(ByVal lConsignmentID As Long, ByVal typConnection As IConnectionVars) As Integer
         Return CInt(GetNumbers("SELECT ISNULL(MAX(I.[ItemNo]), 0) AS [Value] FROM [TMS_CNItemLine] AS I INNER JOIN [TMS_ConsignmentLine] AS L ON L.[ID] = I.[ConsignmentLineID] " &
-                               " WHERE L.[ConsignmentID] = " & lConsignmentID, typConnection).DefaultIfEmpty(0).First)
+                               " WHERE L.[ConsignmentID] = @ConsignmentID", typConnection, New Hashtable From {{"@ConsignmentID", lConsignmentID}}).DefaultIfEmpty(0).First)
     End Function
 
     ''' <summary>
@@ -95,7 +95,7 @@ Public Class clsCNItemLine
     ''' </summary>
     Public Shared Function GetPODList(ByVal lConsignmentID As Long, ByVal typConnection As IConnectionVars) As List(Of Long)
         Return GetNumbers("SELECT DISTINCT I.[PODID] AS [Value] FROM [TMS_CNItemLine] AS I INNER JOIN [TMS_ConsignmentLine] AS L ON L.[ID] = I.[ConsignmentLineID] " &
-                          " WHERE L.[ConsignmentID] = " & lConsignmentID & " AND I.[PODID] > 0", typConnection)
+                          " WHERE L.[ConsignmentID] = @ConsignmentID AND I.[PODID] > 0", typConnection, New Hashtable From {{"@ConsignmentID", lConsignmentID}})
     End Function
 
     ''' <summary>
@@ -103,7 +103,7 @@ Public Class clsCNItemLine
     ''' </summary>
     Public Shared Function GetConsignmentListForPODs(ByVal lPODID As Long, ByVal typConnection As IConnectionVars) As List(Of Long)
         Return GetNumbers("SELECT DISTINCT L.[ConsignmentID] AS [Value] FROM [TMS_CNItemLine] AS I INNER JOIN [TMS_ConsignmentLine] AS L ON L.[ID] = I.[ConsignmentLineID] " &
-                          " WHERE I.[PODID] = " & lPODID, typConnection)
+                          " WHERE I.[PODID] = @PODID", typConnection, New Hashtable From {{"@PODID", lPODID}})
     End Function
 #End Region
 
@@ -129,13 +129,13 @@ Public Class clsCNItemLine
                                          ByVal bContainersOnly As Boolean, ByVal typConnection As IConnectionVars) As Boolean
         Try
             Dim lLocationTypeID As Long = clsParamVar.GetID(typConnection, "TRACKING_LOCATION", CInt(eLocationType), ReturnTypes.NumField1, False)
-            Dim sItems As String = "FROM [TMS_CNItemLine] AS I INNER JOIN [TMS_ConsignmentLine] AS L ON L.[ID] = I.[ConsignmentLineID] WHERE L.[ConsignmentID] = " & lConsignmentID
-            If bContainersOnly Then sItems &= " AND I.[ID] IN (SELECT [CNItemLineID] FROM [TMS_ConsignmentContainer] WHERE [ConsignmentID] = " & lConsignmentID & ")"
+            Dim sItems As String = "FROM [TMS_CNItemLine] AS I INNER JOIN [TMS_ConsignmentLine] AS L ON L.[ID] = I.[ConsignmentLineID] WHERE L.[ConsignmentID] = @ConsignmentID"
+            If bContainersOnly Then sItems &= " AND I.[ID] IN (SELECT [CNItemLineID] FROM [TMS_ConsignmentContainer] WHERE [ConsignmentID] = @ConsignmentID)"
             Dim sSQL As String = "SELECT COUNT(*) AS [Value] " & sItems & vbNewLine &
                                  " UNION ALL SELECT COUNT(*) " & sItems & " AND NOT EXISTS (SELECT 1 FROM [TMS_ConsignmentPlanning] AS P WHERE P.[CNItemLineID] = I.[ID]" &
-                                 " AND P.[LocationReferenceTypeID] = " & lLocationTypeID & " AND P.[LocationReferenceID] = " & lLocationID &
+                                 " AND P.[LocationReferenceTypeID] = @LocationTypeID AND P.[LocationReferenceID] = @LocationID" &
                                  " AND P.[InActualFlag] = 1 AND P.[OutActualFlag] = 0)"
-            Dim lstCounts As List(Of Long) = GetNumbers(sSQL, typConnection)
+            Dim lstCounts As List(Of Long) = GetNumbers(sSQL, typConnection, New Hashtable From {{"@ConsignmentID", lConsignmentID}, {"@LocationTypeID", lLocationTypeID}, {"@LocationID", lLocationID}})
             Return lstCounts.Count = 2 AndAlso lstCounts(0) > 0 AndAlso lstCounts(1) = 0
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
@@ -176,10 +176,10 @@ Public Class clsCNItemLine
     ''' <summary>
     ''' The first column of every row of the query as numbers; empty on an error.
     ''' </summary>
-    Private Shared Function GetNumbers(ByVal sSQL As String, ByVal typConnection As IConnectionVars) As List(Of Long)
+    Private Shared Function GetNumbers(ByVal sSQL As String, ByVal typConnection As IConnectionVars, ByVal htParameters As Hashtable) As List(Of Long)
         Dim lstValues As New List(Of Long)
         Try
-            Dim dtsValues As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+            Dim dtsValues As DataSet = typConnection.dbcConnector.GetDataSet(sSQL, "Table", htParameters)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsValues)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

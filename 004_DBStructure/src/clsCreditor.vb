@@ -115,17 +115,17 @@ Public Class clsCreditor
 #Region "Get Routines"
 
     Public Shared Function GetCreditor(ByVal lCreditorID As Long, ByVal typConnection As IConnectionVars, Optional ByVal bHeaderOnly As Boolean = False) As cls_Creditor
-        Return GetCreditor(" WHERE [ID] = " & lCreditorID, typConnection, bHeaderOnly)
+        Return GetCreditor(" WHERE [ID] = @ID", typConnection, bHeaderOnly, New Hashtable From {{"@ID", lCreditorID}})
     End Function
 
     ''' <summary>
     ''' The first creditor that sSearchClause selects (an empty one when none). Unless bHeaderOnly,
     ''' its postal and operational addresses and GL accounts are loaded too.
     ''' </summary>
-    Public Shared Function GetCreditor(ByVal sSearchClause As String, ByVal typConnection As IConnectionVars, Optional ByVal bHeaderOnly As Boolean = False) As cls_Creditor
+    Public Shared Function GetCreditor(ByVal sSearchClause As String, ByVal typConnection As IConnectionVars, Optional ByVal bHeaderOnly As Boolean = False, Optional ByVal htParameters As Hashtable = Nothing) As cls_Creditor
         Dim typCreditor As New cls_Creditor
         Try
-            typCreditor = Populate_Creditor(typConnection.dbcConnector.GetDataSet(GetSQL_Creditor(sSearchClause, typConnection)), typConnection)
+            typCreditor = Populate_Creditor(typConnection.dbcConnector.GetDataSet(GetSQL_Creditor(sSearchClause, typConnection), "Table", htParameters), typConnection)
             If typCreditor.ID > 0 AndAlso Not bHeaderOnly Then
                 clsAddress.GetAddress(typConnection, typCreditor.PostalAddressID, typCreditor.PostalAddress)
                 clsAddress.GetAddress(typConnection, typCreditor.OperationalAddressID, typCreditor.OperationalAddress)
@@ -150,17 +150,21 @@ Public Class clsCreditor
     Public Function GetDetails(ByRef lID As Long, Optional ByRef sCode As String = "", Optional ByRef sDescription As String = "", Optional ByVal sSearch1 As String = "", Optional ByVal sSearch2 As String = "", Optional ByVal eSearch As AdvancedTextBox.eSearchField = AdvancedTextBox.eSearchField.ID, Optional ByVal chlHandler As CentralHandlerLibrary.Handler = Nothing) As Boolean
         Try
             Dim sSQL As String = " SELECT [ID], [Code], [Name] FROM [Creditor] "
+            Dim htParameters As New Hashtable
             Select Case eSearch
                 Case AdvancedTextBox.eSearchField.ID
-                    sSQL &= " WHERE [ID] = " & lID
+                    sSQL &= " WHERE [ID] = @ID"
+                    htParameters.Add("@ID", lID)
                 Case AdvancedTextBox.eSearchField.Code
-                    sSQL &= " WHERE [Code] = " & chlHandler.DatabaseObject.Str2SQL(sCode)
+                    sSQL &= " WHERE [Code] = @Code"
+                    htParameters.Add("@Code", If(sCode, ""))
                 Case AdvancedTextBox.eSearchField.Description
-                    sSQL &= " WHERE [Name] = " & chlHandler.DatabaseObject.Str2SQL(sDescription)
+                    sSQL &= " WHERE [Name] = @Name"
+                    htParameters.Add("@Name", If(sDescription, ""))
                 Case Else
                     Return False
             End Select
-            Dim dtsDataSet As DataSet = chlHandler.DatabaseObject.GetDataSet(sSQL)
+            Dim dtsDataSet As DataSet = chlHandler.DatabaseObject.GetDataSet(sSQL, "Table", htParameters)
             Select Case chlHandler.DatabaseObject.DatasetIsEmpty(dtsDataSet)
                 Case TrueFalseErrorType.Error
                     chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, chlHandler.DatabaseObject.GetErrorException, MsgBoxStyle.Critical)

@@ -13,7 +13,7 @@ Public Class clsDistributions_BankReconciliation
         Dim bResult As Boolean = False
         Try
             clsBankRecVariables.Initialise(typConnection)
-            Dim dtsDocuments As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT DISTINCT DocumentRefID FROM FMS_DistributionDetail WHERE JournalHeaderID = " & typJournal.ID)
+            Dim dtsDocuments As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT DISTINCT DocumentRefID FROM FMS_DistributionDetail WHERE JournalHeaderID = @JournalHeaderID", "Table", New Hashtable From {{"@JournalHeaderID", typJournal.ID}})
             If typConnection.dbcConnector.DatasetIsEmpty(dtsDocuments) = TrueFalseErrorType.Error Then
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 Return False

@@ -12,7 +12,7 @@ Public Class clsDistributions_Inventory
     Public Shared Function CancelJournal(ByVal typJournal As cls_FMS_JournalHeader, ByVal typConnection As IConnectionVars) As Boolean
         Dim bResult As Boolean = False
         Try
-            Dim dtsDocuments As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT DISTINCT DocumentRefID FROM FMS_DistributionDetail WHERE JournalHeaderID = " & typJournal.ID)
+            Dim dtsDocuments As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT DISTINCT DocumentRefID FROM FMS_DistributionDetail WHERE JournalHeaderID = @JournalHeaderID", "Table", New Hashtable From {{"@JournalHeaderID", typJournal.ID}})
             If typConnection.dbcConnector.DatasetIsEmpty(dtsDocuments) = TrueFalseErrorType.Error Then
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 Return False

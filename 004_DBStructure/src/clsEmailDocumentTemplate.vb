@@ -89,8 +89,8 @@ Public Class clsEmailDocumentTemplate
     End Function
 
     ''' <summary>The first template sCondition finds (a user's own before the shared one), or an empty one.</summary>
-    Public Shared Function GetEmailTemplate(ByVal sCondition As String, ByVal typConnection As IConnectionVars) As cls_EmailDocumentTemplate
-        Dim dtsData As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_EmailDocumentTemplate(typConnection, sCondition) & " ORDER BY [EmailDocumentTemplate].[TemplateUserID] DESC, [EmailDocumentTemplate].[ID] ")
+    Public Shared Function GetEmailTemplate(ByVal sCondition As String, ByVal typConnection As IConnectionVars, Optional ByVal htParameters As Hashtable = Nothing) As cls_EmailDocumentTemplate
+        Dim dtsData As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_EmailDocumentTemplate(typConnection, sCondition) & " ORDER BY [EmailDocumentTemplate].[TemplateUserID] DESC, [EmailDocumentTemplate].[ID] ", "Table", htParameters)
         Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsData)
             Case TrueFalseErrorType._Error
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
@@ -101,7 +101,7 @@ Public Class clsEmailDocumentTemplate
     End Function
 
     Public Shared Function GetEmailTemplate(ByVal lEmailTemplateID As Long, ByVal typConnection As IConnectionVars) As cls_EmailDocumentTemplate
-        Return GetEmailTemplate(" WHERE [EmailDocumentTemplate].[ID] = " & lEmailTemplateID, typConnection)
+        Return GetEmailTemplate(" WHERE [EmailDocumentTemplate].[ID] = @ID", typConnection, New Hashtable From {{"@ID", lEmailTemplateID}})
     End Function
 
     ''' <summary>
@@ -113,8 +113,8 @@ Public Class clsEmailDocumentTemplate
         Try
             Dim lTemplateForID As Long = GetTemplateForID(eEmailAndExportType, typConnection)
             If lUserID = 0 Then lUserID = typConnection.chlHandler.UserID
-            typTemplate = GetEmailTemplate(" WHERE [EmailDocumentTemplate].[TemplateForID] = " & lTemplateForID &
-                                           " AND [EmailDocumentTemplate].[Active] = 1 AND [EmailDocumentTemplate].[TemplateUserID] IN (0, " & lUserID & ")", typConnection)
+            typTemplate = GetEmailTemplate(" WHERE [EmailDocumentTemplate].[TemplateForID] = @TemplateForID" &
+                                           " AND [EmailDocumentTemplate].[Active] = 1 AND [EmailDocumentTemplate].[TemplateUserID] IN (0, @UserID)", typConnection, New Hashtable From {{"@TemplateForID", lTemplateForID}, {"@UserID", lUserID}})
             If typTemplate.ID = 0 AndAlso bShowError Then
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, "No active e-mail template for " & eEmailAndExportType.ToString & ".", MsgBoxStyle.Exclamation)
             End If
@@ -158,7 +158,7 @@ Public Class clsEmailDocumentTemplate
             Case 4 : sSQL = typParam.TextField4
         End Select
         If String.IsNullOrWhiteSpace(sSQL) Then Return Nothing
-        Dim dtsData As DataSet = typConnection.dbcConnector.GetDataSet(sSQL.Replace("@DocumentID", CStr(lDocumentID)))
+        Dim dtsData As DataSet = typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@DocumentID", lDocumentID}})
         If typConnection.dbcConnector.DatasetIsEmpty(dtsData) = TrueFalseErrorType._Error Then
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
             Return Nothing

@@ -37,8 +37,8 @@ Public Class clsEmail_Common
     ''' EmailTypeID) name for the mailing type; lDefaultTypeID when they name none.
     ''' </summary>
     Private Shared Function GetCommsEmailTypeID(ByVal sTable As String, ByVal sKeyColumn As String, ByVal lReferenceID As Long, ByVal lTemplateForID As Long, ByVal lDefaultTypeID As Long, ByVal typConnection As IConnectionVars) As Long
-        Dim sSQL As String = "SELECT [EmailTypeID] FROM [" & sTable & "] WHERE [" & sKeyColumn & "] = " & lReferenceID & " AND [ExportMailingTypeID] = " & lTemplateForID
-        Dim dtsData As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+        Dim sSQL As String = "SELECT [EmailTypeID] FROM [" & sTable & "] WHERE [" & sKeyColumn & "] = @ReferenceID AND [ExportMailingTypeID] = @TemplateForID"
+        Dim dtsData As DataSet = typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@ReferenceID", lReferenceID}, {"@TemplateForID", lTemplateForID}})
         If typConnection.dbcConnector.DatasetIsEmpty(dtsData) = TrueFalseErrorType._False AndAlso Not IsDBNull(dtsData.Tables(0).Rows(0)(0)) AndAlso CLng(dtsData.Tables(0).Rows(0)(0)) > 0 Then
             Return CLng(dtsData.Tables(0).Rows(0)(0))
         End If

@@ -16,8 +16,8 @@ Public Class clsGL_Location
         Dim typLocation As New cls_FMS_GL_Location
         Try
             Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [FMS_GL_Location].[ID], " & typConnection.dbcConnector.GetSQL_MLField("Code", "FMS_GL_Location", "FMS_GL_Location_ML", "Code") &
-                                                                              " FROM [FMS_GL_Location] LEFT JOIN [FMS_GL_Location_ML] ON ([FMS_GL_Location_ML].[GL_LocationID] = [FMS_GL_Location].[ID] AND [FMS_GL_Location_ML].[LanguageID] = " & typConnection.chlHandler.Language.CurrentLanguageID & ")" &
-                                                                              " WHERE [FMS_GL_Location].[ID] = " & lGLLocationID)
+                                                                              " FROM [FMS_GL_Location] LEFT JOIN [FMS_GL_Location_ML] ON ([FMS_GL_Location_ML].[GL_LocationID] = [FMS_GL_Location].[ID] AND [FMS_GL_Location_ML].[LanguageID] = @LanguageID)" &
+                                                                              " WHERE [FMS_GL_Location].[ID] = @ID", "Table", New Hashtable From {{"@LanguageID", typConnection.chlHandler.Language.CurrentLanguageID}, {"@ID", lGLLocationID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

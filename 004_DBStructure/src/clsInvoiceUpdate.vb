@@ -170,9 +170,9 @@ Public Class clsInvoiceUpdate
             Initialise(typConnection)
             Dim typInvoice As cls_FMS_InvoiceHeader = typUpdate.InvoiceHeader
             If typInvoice Is Nothing OrElse typInvoice.ID = 0 Then Return False
-            Dim sSQL As String = " SELECT [ID], [ClosingBalanceAmount] FROM [FMS_DebtorTransaction] WHERE [DebtorID] = " & typInvoice.CustID
-            sSQL &= " AND [ClosingBalanceAmount] < 0 AND [IsReversed] = 0 AND [RecordDate] <= " & typConnection.dbcConnector.Date2SQL(typInvoice.DateField1) & " ORDER BY [RecordDate], [ID] "
-            Dim dtsReceipts As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+            Dim sSQL As String = " SELECT [ID], [ClosingBalanceAmount] FROM [FMS_DebtorTransaction] WHERE [DebtorID] = @DebtorID"
+            sSQL &= " AND [ClosingBalanceAmount] < 0 AND [IsReversed] = 0 AND [RecordDate] <= @RecordDate ORDER BY [RecordDate], [ID] "
+            Dim dtsReceipts As DataSet = typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@DebtorID", typInvoice.CustID}, {"@RecordDate", If(typInvoice.DateField1.Year > 1900, CObj(typInvoice.DateField1), DBNull.Value)}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsReceipts)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
@@ -182,15 +182,23 @@ Public Class clsInvoiceUpdate
             End Select
             Dim decOutstanding As Decimal = CDec(typInvoice.TotalAmount)
             sSQL = ""
+            Dim htParameters As New Hashtable
+            Dim iReceipt As Integer = 0
             For Each dtrReceipt As DataRow In dtsReceipts.Tables(0).Rows
                 If decOutstanding <= 0 Then Exit For
                 Dim decTake As Decimal = Math.Min(decOutstanding, -CDec(dtrReceipt("ClosingBalanceAmount")))
-                sSQL &= " UPDATE [FMS_DebtorTransaction] SET [ClosingBalanceAmount] = [ClosingBalanceAmount] + " & CStr(decTake) & " WHERE [ID] = " & CLng(dtrReceipt("ID")) & vbNewLine
+                iReceipt += 1
+                sSQL &= " UPDATE [FMS_DebtorTransaction] SET [ClosingBalanceAmount] = [ClosingBalanceAmount] + @Take" & iReceipt & " WHERE [ID] = @ReceiptID" & iReceipt & vbNewLine
+                htParameters.Add("@Take" & iReceipt, decTake)
+                htParameters.Add("@ReceiptID" & iReceipt, CLng(dtrReceipt("ID")))
                 decOutstanding -= decTake
             Next
             If sSQL = "" Then Return True
-            sSQL &= " UPDATE [FMS_DebtorTransaction] SET [ClosingBalanceAmount] = " & CStr(decOutstanding) & " WHERE [DocumentTypeID] = " & _lInvoiceDocTypeID & " AND [DocumentReferenceID] = " & typInvoice.ID & vbNewLine
-            Return typConnection.dbcConnector.ExecTransaction(sSQL)
+            sSQL &= " UPDATE [FMS_DebtorTransaction] SET [ClosingBalanceAmount] = @Outstanding WHERE [DocumentTypeID] = @DocumentTypeID AND [DocumentReferenceID] = @InvoiceID" & vbNewLine
+            htParameters.Add("@Outstanding", decOutstanding)
+            htParameters.Add("@DocumentTypeID", _lInvoiceDocTypeID)
+            htParameters.Add("@InvoiceID", typInvoice.ID)
+            Return typConnection.dbcConnector.ExecTransaction(sSQL, htParameters)
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try

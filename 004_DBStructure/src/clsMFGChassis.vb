@@ -57,16 +57,19 @@ Public Class clsMFGChassis
         Return New cls_MFG_Chassis
     End Function
 
-    Public Shared Function GetSQL_Insert_MFG_Chassis(ByVal typChassis As cls_MFG_Chassis, ByVal typConnection As IConnectionVars) As String
+    Public Shared Function GetSQL_Insert_MFG_Chassis(ByVal typChassis As cls_MFG_Chassis, ByVal typConnection As IConnectionVars, ByRef htParameters As Hashtable) As String
         Dim sSQL As String = ""
         With typChassis
             sSQL = " INSERT INTO [MFG_Chassis] ([ProductID], [StatusID], [JobID], [Code], [Description], [Notes], [SalesOrderLineID], [PlyColourID], [CushionColourID]"
             sSQL &= ", [Awning], [ChassisTypeID], [Active], [CreatedBy], [CreatedDate], [LastUpdatedBy], [LastUpdatedDate]) VALUES ("
-            sSQL &= .ProductID & ", " & .StatusID & ", " & .JobID
-            sSQL &= ", " & typConnection.dbcConnector.Str2SQL(.Code) & ", " & typConnection.dbcConnector.Str2SQL(.Description) & ", " & typConnection.dbcConnector.Str2SQL(.Notes)
-            sSQL &= ", " & .SalesOrderLineID & ", " & .PlyColourID & ", " & .CushionColourID & ", " & .Awning & ", " & .ChassisTypeID & ", " & .Active
-            sSQL &= ", " & typConnection.chlHandler.UserID & ", " & typConnection.dbcConnector.Date2SQL(Now)
-            sSQL &= ", " & typConnection.chlHandler.UserID & ", " & typConnection.dbcConnector.Date2SQL(Now) & ") "
+            sSQL &= "@ProductID, @StatusID, @JobID"
+            sSQL &= ", @Code, @Description, @Notes"
+            sSQL &= ", @SalesOrderLineID, @PlyColourID, @CushionColourID, @Awning, @ChassisTypeID, @Active"
+            sSQL &= ", @UserID, @Now"
+            sSQL &= ", @UserID, @Now) "
+            htParameters = New Hashtable From {{"@ProductID", .ProductID}, {"@StatusID", .StatusID}, {"@JobID", .JobID}, {"@Code", If(.Code, "")}, {"@Description", If(.Description, "")}, {"@Notes", If(.Notes, "")},
+                                               {"@SalesOrderLineID", .SalesOrderLineID}, {"@PlyColourID", .PlyColourID}, {"@CushionColourID", .CushionColourID}, {"@Awning", .Awning}, {"@ChassisTypeID", .ChassisTypeID}, {"@Active", .Active},
+                                               {"@UserID", typConnection.chlHandler.UserID}, {"@Now", Now}}
         End With
         Return sSQL
     End Function
@@ -77,11 +80,12 @@ Public Class clsMFGChassis
     Public Function InsertMFG_Chassis(ByVal typChassis As cls_MFG_Chassis, ByVal typConnection As IConnectionVars, ByVal bInTransaction As Boolean) As Boolean
         Dim bOK As Boolean = False
         Try
-            Dim sSQL As String = GetSQL_Insert_MFG_Chassis(typChassis, typConnection)
+            Dim htParameters As Hashtable = Nothing
+            Dim sSQL As String = GetSQL_Insert_MFG_Chassis(typChassis, typConnection, htParameters)
             If bInTransaction Then
-                bOK = typConnection.dbcConnector.ExecTransaction(sSQL)
+                bOK = typConnection.dbcConnector.ExecTransaction(sSQL, htParameters)
             Else
-                bOK = typConnection.dbcConnector.ExecSQL(sSQL)
+                bOK = typConnection.dbcConnector.ExecSQL(sSQL, htParameters)
             End If
             If Not bOK Then typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
         Catch ex As Exception
