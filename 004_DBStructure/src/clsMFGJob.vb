@@ -735,7 +735,7 @@ Partial Public Class clsMFGJob
     Public Function GetMFG_Job(ByVal lJobID As Long, Optional ByVal bHeaderOnly As Boolean = False, Optional ByVal bSetPrevious As Boolean = True) As cls_MFG_Job
         Dim typJob As New cls_MFG_Job
         Try
-            Dim dtsDataset As DataSet = _dbcConnector.GetDataSet(" SELECT * FROM [MFG_Job] WHERE [ID] = " & lJobID)
+            Dim dtsDataset As DataSet = _dbcConnector.GetDataSet(" SELECT * FROM [MFG_Job] WHERE [ID] = @ID", "Table", New Hashtable From {{"@ID", lJobID}})
             Select Case _dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType.Error
                     _chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, _dbcConnector.GetErrorException, MsgBoxStyle.Critical)
@@ -798,7 +798,7 @@ Partial Public Class clsMFGJob
                     If Not IsDBNull(dtrRow("ProductionSequence")) Then typJob.ProductionSequence = CLng(dtrRow("ProductionSequence"))
                     If Not IsDBNull(dtrRow("RunJobSequence")) Then typJob.RunJobSequence = CLng(dtrRow("RunJobSequence"))
                     If Not bHeaderOnly Then
-                        Dim dtsProcesses As DataSet = _dbcConnector.GetDataSet(" SELECT * FROM [MFG_JobProcess] WHERE [JobID] = " & typJob.ID & " ORDER BY [SortingPosition], [ID] ")
+                        Dim dtsProcesses As DataSet = _dbcConnector.GetDataSet(" SELECT * FROM [MFG_JobProcess] WHERE [JobID] = @JobID ORDER BY [SortingPosition], [ID] ", "Table", New Hashtable From {{"@JobID", typJob.ID}})
                         Dim lstProcesses As New List(Of cls_MFG_BOMProcess)
                         If _dbcConnector.DatasetIsEmpty(dtsProcesses) = TrueFalseErrorType.False Then
                             For Each dtrProcess As DataRow In dtsProcesses.Tables(0).Rows
@@ -833,7 +833,7 @@ Partial Public Class clsMFGJob
     ''' True when a put-away (WMS_PutAway.MfgJobID) has been made for the job.
     ''' </summary>
     Public Function IsJobInPutaway(ByVal lJobID As Long) As Boolean
-        Dim dtsDataset As DataSet = _dbcConnector.GetDataSet(" SELECT TOP 1 [ID] FROM [WMS_PutAway] WHERE [MfgJobID] = " & lJobID)
+        Dim dtsDataset As DataSet = _dbcConnector.GetDataSet(" SELECT TOP 1 [ID] FROM [WMS_PutAway] WHERE [MfgJobID] = @MfgJobID", "Table", New Hashtable From {{"@MfgJobID", lJobID}})
         Select Case _dbcConnector.DatasetIsEmpty(dtsDataset)
             Case TrueFalseErrorType.Error
                 _chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, _dbcConnector.GetErrorException, MsgBoxStyle.Critical)
@@ -1008,7 +1008,7 @@ Partial Public Class clsMFGJob
     ''' </summary>
     Public Shared Function GetJobWorkCentreID(ByVal typConnection As IConnectionVars, ByVal lBOMID As Long, ByVal lDefaultWorkCentreID As Long) As Long
         Try
-            Dim dtsRouting As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT TOP 1 [WorkCentreID] FROM [MFG_RoutingDetail] WHERE [BOMID] = " & lBOMID & " AND [WorkCentreID] > 0 ORDER BY [ID] ")
+            Dim dtsRouting As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT TOP 1 [WorkCentreID] FROM [MFG_RoutingDetail] WHERE [BOMID] = @BOMID AND [WorkCentreID] > 0 ORDER BY [ID] ", "Table", New Hashtable From {{"@BOMID", lBOMID}})
             If typConnection.dbcConnector.DatasetIsEmpty(dtsRouting) = TrueFalseErrorType.False Then Return CLng(dtsRouting.Tables(0).Rows(0)("WorkCentreID"))
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)

@@ -15,7 +15,7 @@ Public Class clsPackage
     Public Shared Function GetWMS_Package(ByVal typConnection As IConnectionVars, ByVal lPackageID As Long, Optional ByVal bIncludeLines As Boolean = False, Optional ByVal bIncludeLineDetails As Boolean = False) As cls_WMS_Package
         Dim typPackage As New cls_WMS_Package
         Try
-            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet("SELECT [WMS_Package].* FROM [WMS_Package] WHERE [ID] = " & lPackageID)
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet("SELECT [WMS_Package].* FROM [WMS_Package] WHERE [ID] = @ID", "Table", New Hashtable From {{"@ID", lPackageID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType._Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

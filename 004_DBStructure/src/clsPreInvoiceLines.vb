@@ -14,7 +14,7 @@ Public Class clsPreInvoiceLines
     Public Shared Function GetPreInvoiceLines(ByVal lPreInvoiceID As Long, ByVal typConnection As IConnectionVars) As cls_FMS_PreInvoiceLines()
         Dim lstLines As New List(Of cls_FMS_PreInvoiceLines)
         Try
-            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT * FROM [FMS_PreInvoiceLines] WHERE [PreInvoiceHeaderID] = " & lPreInvoiceID & " ORDER BY [ID] ")
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT * FROM [FMS_PreInvoiceLines] WHERE [PreInvoiceHeaderID] = @PreInvoiceHeaderID ORDER BY [ID] ", "Table", New Hashtable From {{"@PreInvoiceHeaderID", lPreInvoiceID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

@@ -19,7 +19,7 @@ Public Class clsProcedureLine
     Public Shared Function GetProcedureLines_Cached(ByVal lProcedureID As Long, ByVal typConnection As IConnectionVars) As DataView
         Try
             If _dicProcedureLines.ContainsKey(lProcedureID) Then Return _dicProcedureLines(lProcedureID)
-            Dim dtsLines As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [ID], [ProcedureID], " & LINE_COLUMNS & " FROM [VALLATRO_ProcedureLine] WHERE [ProcedureID] = " & lProcedureID & " ORDER BY [LineNumber] ")
+            Dim dtsLines As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [ID], [ProcedureID], " & LINE_COLUMNS & " FROM [VALLATRO_ProcedureLine] WHERE [ProcedureID] = @ProcedureID ORDER BY [LineNumber] ", "Table", New Hashtable From {{"@ProcedureID", lProcedureID}})
             If typConnection.dbcConnector.DatasetIsEmpty(dtsLines) = TrueFalseErrorType.Error Then
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 Return New DataView(New DataSet().Tables.Add("Table"))
@@ -51,10 +51,10 @@ Public Class clsProcedureLine
         Try
             _dicProcedureLines.Remove(typProcedure.ID)
             If typProcedure._OriginalID <= 0 OrElse typProcedure._OriginalID = typProcedure.ID Then Return True
-            Dim sSQL As String = " DECLARE @ProcedureID BIGINT = " & typProcedure.ID & vbNewLine
+            Dim sSQL As String = " DECLARE @ProcedureID BIGINT = @SavedProcedureID" & vbNewLine
             sSQL &= " IF NOT EXISTS (SELECT [ID] FROM [VALLATRO_ProcedureLine] WHERE [ProcedureID] = @ProcedureID) " & vbNewLine
             sSQL &= GetSQL_CopyProcedureLines(typProcedure._OriginalID, typConnection)
-            Return typConnection.dbcConnector.ExecTransaction(sSQL)
+            Return typConnection.dbcConnector.ExecTransaction(sSQL, New Hashtable From {{"@SavedProcedureID", typProcedure.ID}})
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try

@@ -212,10 +212,10 @@ Partial Public Class clsProduct
     ''' product when none does. With bGetImage its image is read too; unless bProductOnly its
     ''' alternate units of measure and allergens are loaded as well.
     ''' </summary>
-    Public Shared Function GetProduct(ByVal typConnection As IConnectionVars, ByVal sCondition As String, Optional ByVal bGetImage As Boolean = False, Optional ByVal bProductOnly As Boolean = True) As cls_Product
+    Public Shared Function GetProduct(ByVal typConnection As IConnectionVars, ByVal sCondition As String, Optional ByVal bGetImage As Boolean = False, Optional ByVal bProductOnly As Boolean = True, Optional ByVal htParameters As Hashtable = Nothing) As cls_Product
         Dim typProduct As New cls_Product
         Try
-            Dim lstProducts As List(Of cls_Product) = Populate_ProductList(typConnection, typConnection.dbcConnector.GetDataSet(GetSQL_Product(typConnection, sCondition, bGetImage)), 0, bGetImage)
+            Dim lstProducts As List(Of cls_Product) = Populate_ProductList(typConnection, typConnection.dbcConnector.GetDataSet(GetSQL_Product(typConnection, sCondition, bGetImage), "Table", htParameters), 0, bGetImage)
             If lstProducts.Count = 0 Then Return typProduct
             typProduct = lstProducts(0)
             If Not bProductOnly Then
@@ -274,7 +274,7 @@ Partial Public Class clsProduct
             bOK = typConnection.dbcConnector.ExecTransaction(GetSQL_Insert_Product(typProduct, sImageName, bAutoIncrementFileMakerID, typConnection, sProductCodeSQL), htParameters)
             If bOK Then typProduct.ID = typConnection.dbcConnector.Identity
             If bOK AndAlso bGenerateCode Then
-                Dim dtsCode As DataSet = typConnection.dbcConnector.GetDataSet("SELECT [Code] FROM [Product] WHERE [ID] = " & typProduct.ID)
+                Dim dtsCode As DataSet = typConnection.dbcConnector.GetDataSet("SELECT [Code] FROM [Product] WHERE [ID] = @ID", "Table", New Hashtable From {{"@ID", typProduct.ID}})
                 If typConnection.dbcConnector.DatasetIsEmpty(dtsCode) = TrueFalseErrorType.False Then typProduct.Code = dtsCode.Tables(0).Rows(0).Item(0).ToString
             End If
             If Not bWithinTxn Then
@@ -291,7 +291,7 @@ Partial Public Class clsProduct
 
     ''' <summary>The product with this ID (see the overload above).</summary>
     Public Shared Function GetProduct(ByVal typConnection As IConnectionVars, ByVal lProductID As Long, Optional ByVal bGetImage As Boolean = False, Optional ByVal bProductOnly As Boolean = True) As cls_Product
-        Return GetProduct(typConnection, " WHERE [ID] = " & lProductID, bGetImage, bProductOnly)
+        Return GetProduct(typConnection, " WHERE [ID] = @ID", bGetImage, bProductOnly, New Hashtable From {{"@ID", lProductID}})
     End Function
 
     Public Shared Function GetSummarisedDetails(ByVal lProductID As Int64, ByVal typConnection As IConnectionVars) As DataSet

@@ -25,9 +25,9 @@ Public Class clsProductWarehouseBatchBin
     End Function
 
     ' The first row sCondition selects, or a blank one (ID 0).
-    Private Shared Function GetFirst(ByVal sCondition As String, ByVal typConnection As IConnectionVars) As cls_WMS_ProdWHBatchBin
+    Private Shared Function GetFirst(ByVal sCondition As String, ByVal typConnection As IConnectionVars, Optional ByVal htParameters As Hashtable = Nothing) As cls_WMS_ProdWHBatchBin
         Try
-            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_WMS_ProdWHBatchBin(typConnection, sCondition & " ORDER BY [ID] "))
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_WMS_ProdWHBatchBin(typConnection, sCondition & " ORDER BY [ID] "), "Table", htParameters)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType._Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
@@ -40,10 +40,28 @@ Public Class clsProductWarehouseBatchBin
         Return New cls_WMS_ProdWHBatchBin
     End Function
 
-    ' The WHERE of the row holding one key; a date of year 1 means none (NULL).
+    ' The WHERE of the row holding one key; a date of year 1 means none (NULL). Given htParameters,
+    ' the key's values go into it as parameters; else they stand in the text.
     Private Shared Function GetSQL_KeyCondition(ByVal lPrincipalID As Long, ByVal lProductID As Long, ByVal lWarehouseID As Long, ByVal lBinLocationID As Long,
                                                 ByVal sSerialBatch As String, ByVal lGradeID As Long, ByVal dteUseByDate As Date, ByVal dteMfgDate As Date,
-                                                ByVal lStockNotesID As Long, ByVal typConnection As IConnectionVars) As String
+                                                ByVal lStockNotesID As Long, ByVal typConnection As IConnectionVars, Optional ByVal htParameters As Hashtable = Nothing) As String
+        If htParameters IsNot Nothing Then
+            htParameters("@ProductID") = lProductID
+            htParameters("@WarehouseID") = lWarehouseID
+            htParameters("@BinLocationID") = lBinLocationID
+            htParameters("@PrincipalID") = lPrincipalID
+            htParameters("@Serial_Batch") = If(sSerialBatch, "")
+            htParameters("@GradeID") = lGradeID
+            htParameters("@UseByDate") = If(dteUseByDate.Year > 1900, CObj(dteUseByDate), DBNull.Value)
+            htParameters("@MfgDate") = If(dteMfgDate.Year > 1900, CObj(dteMfgDate), DBNull.Value)
+            htParameters("@StockNotesID") = lStockNotesID
+            Dim sCondition As String = " WHERE [ProductID] = @ProductID AND [WarehouseID] = @WarehouseID AND [BinLocationID] = @BinLocationID"
+            sCondition &= " AND [PrincipalID] = @PrincipalID AND [Serial_Batch] = @Serial_Batch AND [GradeID] = @GradeID"
+            sCondition &= If(dteUseByDate.Year > 1, " AND [UseByDate] = @UseByDate", " AND [UseByDate] IS NULL ")
+            sCondition &= If(dteMfgDate.Year > 1, " AND [MfgDate] = @MfgDate", " AND [MfgDate] IS NULL ")
+            If lStockNotesID >= 0 Then sCondition &= " AND [StockNotesID] = @StockNotesID"
+            Return sCondition
+        End If
         Dim sSQL As String = " WHERE [ProductID] = " & lProductID & " AND [WarehouseID] = " & lWarehouseID & " AND [BinLocationID] = " & lBinLocationID
         sSQL &= " AND [PrincipalID] = " & lPrincipalID
         sSQL &= " AND [Serial_Batch] = " & typConnection.dbcConnector.Str2SQL(If(sSerialBatch, ""))
@@ -56,13 +74,14 @@ Public Class clsProductWarehouseBatchBin
 
     ''' <summary>The row with this ID (blank when there is none).</summary>
     Public Shared Function GetWMS_ProdWHBatchBin(ByVal lProdWHBatchBinID As Long, ByVal typConnection As IConnectionVars) As cls_WMS_ProdWHBatchBin
-        Return GetFirst(" WHERE [ID] = " & lProdWHBatchBinID, typConnection)
+        Return GetFirst(" WHERE [ID] = @ID", typConnection, New Hashtable From {{"@ID", lProdWHBatchBinID}})
     End Function
 
     ''' <summary>The row a stock transaction moves (blank when there is none yet).</summary>
     Public Shared Function GetWMS_ProdWHBatchBin(ByVal typTransaction As cls_WMS_StockTransaction, ByVal typConnection As IConnectionVars) As cls_WMS_ProdWHBatchBin
+        Dim htParameters As New Hashtable
         With typTransaction
-            Return GetFirst(GetSQL_KeyCondition(.PrincipalID, .ProductID, .WarehouseID, .BinLocationID, .Serial_Batch, .GradeID, .UseByDate, .MfgDate, .StockNotesID, typConnection), typConnection)
+            Return GetFirst(GetSQL_KeyCondition(.PrincipalID, .ProductID, .WarehouseID, .BinLocationID, .Serial_Batch, .GradeID, .UseByDate, .MfgDate, .StockNotesID, typConnection, htParameters), typConnection, htParameters)
         End With
     End Function
 
@@ -72,16 +91,18 @@ Public Class clsProductWarehouseBatchBin
     ''' </summary>
     Public Shared Function GetProdWHBatchBin(ByVal lProductID As Long, ByVal lWarehouseID As Long, ByVal lBinLocationID As Long, ByVal lGradeID As Long, ByVal sSerialBatch As String,
                                              ByVal dteMfgDate As Date, ByVal dteUseByDate As Date, ByVal typConnection As IConnectionVars) As cls_WMS_ProdWHBatchBin
-        Dim sCondition As String = " WHERE [ProductID] = " & lProductID & " AND [WarehouseID] = " & lWarehouseID & " AND [BinLocationID] = " & lBinLocationID &
-                                   " AND [GradeID] = " & lGradeID & " AND [Serial_Batch] = " & typConnection.dbcConnector.Str2SQL(If(sSerialBatch, ""))
-        sCondition &= If(dteUseByDate.Year > 1, " AND [UseByDate] = " & typConnection.dbcConnector.Date2SQL(dteUseByDate), " AND [UseByDate] IS NULL ")
-        sCondition &= If(dteMfgDate.Year > 1, " AND [MfgDate] = " & typConnection.dbcConnector.Date2SQL(dteMfgDate), " AND [MfgDate] IS NULL ")
-        Return GetFirst(sCondition, typConnection)
+        Dim sCondition As String = " WHERE [ProductID] = @ProductID AND [WarehouseID] = @WarehouseID AND [BinLocationID] = @BinLocationID" &
+                                   " AND [GradeID] = @GradeID AND [Serial_Batch] = @Serial_Batch"
+        sCondition &= If(dteUseByDate.Year > 1, " AND [UseByDate] = @UseByDate", " AND [UseByDate] IS NULL ")
+        sCondition &= If(dteMfgDate.Year > 1, " AND [MfgDate] = @MfgDate", " AND [MfgDate] IS NULL ")
+        Return GetFirst(sCondition, typConnection, New Hashtable From {{"@ProductID", lProductID}, {"@WarehouseID", lWarehouseID}, {"@BinLocationID", lBinLocationID}, {"@GradeID", lGradeID}, {"@Serial_Batch", If(sSerialBatch, "")},
+                                                                    {"@UseByDate", If(dteUseByDate.Year > 1900, CObj(dteUseByDate), DBNull.Value)}, {"@MfgDate", If(dteMfgDate.Year > 1900, CObj(dteMfgDate), DBNull.Value)}})
     End Function
 
     ''' <summary>The first row of the product in the bin (blank when there is none).</summary>
     Public Shared Function GetProdWHBatchBin(ByVal lProductID As Long, ByVal lWarehouseID As Long, ByVal lBinLocationID As Long, ByVal typConnection As IConnectionVars) As cls_WMS_ProdWHBatchBin
-        Return GetFirst(" WHERE [ProductID] = " & lProductID & " AND [WarehouseID] = " & lWarehouseID & " AND [BinLocationID] = " & lBinLocationID, typConnection)
+        Return GetFirst(" WHERE [ProductID] = @ProductID AND [WarehouseID] = @WarehouseID AND [BinLocationID] = @BinLocationID", typConnection,
+                        New Hashtable From {{"@ProductID", lProductID}, {"@WarehouseID", lWarehouseID}, {"@BinLocationID", lBinLocationID}})
     End Function
 
     ' Inserts an empty row (no stock) for the key of typBatchBin, in the caller's transaction if
@@ -119,7 +140,8 @@ Public Class clsProductWarehouseBatchBin
     Public Shared Function CreateDefaultEntry(ByVal lProductID As Long, ByVal lWarehouseID As Long, ByVal lBinLocationID As Long, ByVal lPrincipalID As Long, ByVal typConnection As IConnectionVars) As Long
         Try
             Dim typBatchBin As New cls_WMS_ProdWHBatchBin With {.ProductID = lProductID, .WarehouseID = lWarehouseID, .BinLocationID = lBinLocationID, .PrincipalID = lPrincipalID}
-            Dim typExisting As cls_WMS_ProdWHBatchBin = GetFirst(GetSQL_KeyCondition(lPrincipalID, lProductID, lWarehouseID, lBinLocationID, "", 0, Date.MinValue, Date.MinValue, 0, typConnection), typConnection)
+            Dim htParameters As New Hashtable
+            Dim typExisting As cls_WMS_ProdWHBatchBin = GetFirst(GetSQL_KeyCondition(lPrincipalID, lProductID, lWarehouseID, lBinLocationID, "", 0, Date.MinValue, Date.MinValue, 0, typConnection, htParameters), typConnection, htParameters)
             If typExisting.ID > 0 Then Return typExisting.ID
             Return InsertEmptyRow(typBatchBin, typConnection)
         Catch ex As Exception
@@ -134,8 +156,9 @@ Public Class clsProductWarehouseBatchBin
     ''' </summary>
     Public Shared Function CreateDefaultEntryIfMissing(ByVal typBatchBin As cls_WMS_ProdWHBatchBin, ByVal typConnection As IConnectionVars) As Long
         Try
+            Dim htParameters As New Hashtable
             With typBatchBin
-                If GetFirst(GetSQL_KeyCondition(.PrincipalID, .ProductID, .WarehouseID, .BinLocationID, .Serial_Batch, .GradeID, .UseByDate, .MfgDate, .StockNotesID, typConnection), typConnection).ID > 0 Then Return 0
+                If GetFirst(GetSQL_KeyCondition(.PrincipalID, .ProductID, .WarehouseID, .BinLocationID, .Serial_Batch, .GradeID, .UseByDate, .MfgDate, .StockNotesID, typConnection, htParameters), typConnection, htParameters).ID > 0 Then Return 0
             End With
             Return InsertEmptyRow(typBatchBin, typConnection)
         Catch ex As Exception
@@ -198,16 +221,16 @@ Public Class clsProductWarehouseBatchBin
                                   ", less than the " & -typTransaction.Qty & " taken.", bFromServer, typConnection)
                 End If
 
-                Dim sSQL As String = " UPDATE [WMS_ProdWHBatchBin] SET [SOHQty] = [SOHQty] + " & Str(CDbl(typTransaction.Qty)).Trim & ", [LastMovement] = GETDATE() "
+                Dim sSQL As String = " UPDATE [WMS_ProdWHBatchBin] SET [SOHQty] = [SOHQty] + @Qty, [LastMovement] = GETDATE() "
                 If typTransaction.Qty > 0 Then sSQL &= ", [LastReceiptDate] = GETDATE() "
-                sSQL &= " WHERE [ID] = " & typBatchBin.ID
-                If Not typConnection.dbcConnector.ExecTransaction(sSQL) Then Return Failed("UpdateStockLevels: " & sSQL, bFromServer, typConnection)
+                sSQL &= " WHERE [ID] = @ID"
+                If Not typConnection.dbcConnector.ExecTransaction(sSQL, New Hashtable From {{"@Qty", typTransaction.Qty}, {"@ID", typBatchBin.ID}}) Then Return Failed("UpdateStockLevels: " & sSQL, bFromServer, typConnection)
 
                 If Not clsProductWarehouseBatch.UpdateWMS_ProdWHBatch(typTransaction, typConnection) Then Return Failed("UpdateStockLevels: the batch level of product " & typTransaction.ProductID & " was not updated.", bFromServer, typConnection)
 
-                sSQL = " UPDATE [WMS_ProdWH] SET [SOHQty] = [SOHQty] + " & Str(CDbl(typTransaction.Qty)).Trim &
-                       " WHERE [WarehouseID] = " & typTransaction.WarehouseID & " AND [ProductID] = " & typTransaction.ProductID & " AND [PrincipalID] = " & typTransaction.PrincipalID
-                If Not typConnection.dbcConnector.ExecTransaction(sSQL) Then Return Failed("UpdateStockLevels: " & sSQL, bFromServer, typConnection)
+                sSQL = " UPDATE [WMS_ProdWH] SET [SOHQty] = [SOHQty] + @Qty" &
+                       " WHERE [WarehouseID] = @WarehouseID AND [ProductID] = @ProductID AND [PrincipalID] = @PrincipalID"
+                If Not typConnection.dbcConnector.ExecTransaction(sSQL, New Hashtable From {{"@Qty", typTransaction.Qty}, {"@WarehouseID", typTransaction.WarehouseID}, {"@ProductID", typTransaction.ProductID}, {"@PrincipalID", typTransaction.PrincipalID}}) Then Return Failed("UpdateStockLevels: " & sSQL, bFromServer, typConnection)
             Next
             Return True
         Catch ex As Exception
@@ -301,18 +324,25 @@ Public Class clsProductWarehouseBatchBin
             Next
             If decRemainSOH <= 0 Then Return 0
 
+            Dim htParameters As New Hashtable From {{"@PrincipalID", lPrincipalID}, {"@ProductID", CLng(rowLine.Item("ProductID"))}, {"@WarehouseID", lWarehouseID}, {"@GradeID", lGradeID},
+                                                    {"@Date", If(dteDate.Year > 1900, CObj(dteDate.Date), DBNull.Value)}}
             Dim sSQL As String = " SELECT *, [SOHQty] - [ReservedQty] AS [FreeQty] FROM [WMS_ProdWHBatchBin] " &
-                                 " WHERE [PrincipalID] = " & lPrincipalID & " AND [ProductID] = " & CLng(rowLine.Item("ProductID")) & " AND [WarehouseID] = " & lWarehouseID &
+                                 " WHERE [PrincipalID] = @PrincipalID AND [ProductID] = @ProductID AND [WarehouseID] = @WarehouseID" &
                                  " AND [BinLocationID] > 0 AND [SOHQty] - [ReservedQty] > 0 "
             If lGradeID > 0 Then
-                sSQL &= " AND [GradeID] = " & lGradeID
+                sSQL &= " AND [GradeID] = @GradeID"
             ElseIf bGradedStockOnly Then
                 sSQL &= " AND [GradeID] > 0 "
             End If
-            If Not bIncludeExpired Then sSQL &= " AND ([UseByDate] IS NULL OR [UseByDate] >= " & typConnection.dbcConnector.Date2SQL(dteDate.Date) & ") "
-            If lstExcludeBinIDs IsNot Nothing AndAlso lstExcludeBinIDs.Count > 0 Then sSQL &= " AND [BinLocationID] NOT IN (" & String.Join(", ", lstExcludeBinIDs) & ") "
+            If Not bIncludeExpired Then sSQL &= " AND ([UseByDate] IS NULL OR [UseByDate] >= @Date) "
+            If lstExcludeBinIDs IsNot Nothing AndAlso lstExcludeBinIDs.Count > 0 Then
+                sSQL &= " AND [BinLocationID] NOT IN (" & String.Join(", ", lstExcludeBinIDs.Select(Function(lBinID, iIndex) "@ExcludeBinID" & iIndex)) & ") "
+                For iIndex As Integer = 0 To lstExcludeBinIDs.Count - 1
+                    htParameters.Add("@ExcludeBinID" & iIndex, lstExcludeBinIDs(iIndex))
+                Next
+            End If
             sSQL &= " ORDER BY CASE WHEN [UseByDate] IS NULL THEN 1 ELSE 0 END, [UseByDate], [MfgDate], [LastReceiptDate], [ID] "
-            Dim dtsStock As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+            Dim dtsStock As DataSet = typConnection.dbcConnector.GetDataSet(sSQL, "Table", htParameters)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsStock)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
@@ -353,7 +383,7 @@ Public Class clsProductWarehouseBatchBin
             Dim rowLine As DataRow = dtsLines.Tables(0).Rows(iLine)
             Dim lShortRowID As Long = CreateDefaultEntry(CLng(rowLine.Item("ProductID")), lWarehouseID, -99, lPrincipalID, typConnection)
             If lShortRowID <= 0 Then Exit Sub
-            Dim dtsStock As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_WMS_ProdWHBatchBin(typConnection, " WHERE [ID] = " & lShortRowID))
+            Dim dtsStock As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_WMS_ProdWHBatchBin(typConnection, " WHERE [ID] = @ID"), "Table", New Hashtable From {{"@ID", lShortRowID}})
             If typConnection.dbcConnector.DatasetIsEmpty(dtsStock) <> TrueFalseErrorType.False Then Exit Sub
             Dim decConv As Decimal = GetLineConversion(rowLine)
             AddBatchLine(dtsLines, dtsBatchDetails, iLine, sLineIDField, sQtyField, dtsStock.Tables(0).Rows(0), decQty * decConv, decConv)
