@@ -15,7 +15,7 @@ Public Class clsProspect
     Public Shared Function GetProspect(ByVal lProspectID As Long, ByVal typConnection As IConnectionVars, Optional ByVal bHeaderOnly As Boolean = False) As cls_Prospect
         Dim typProspect As New cls_Prospect
         Try
-            Dim dtsProspect As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [ProspectNo], [ProspectName], [PostalAddressID], [PostalContactPerson] FROM [CRM_Prospect] WHERE [ID] = " & lProspectID)
+            Dim dtsProspect As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [ProspectNo], [ProspectName], [PostalAddressID], [PostalContactPerson] FROM [CRM_Prospect] WHERE [ID] = @ID", "Table", New Hashtable From {{"@ID", lProspectID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsProspect)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

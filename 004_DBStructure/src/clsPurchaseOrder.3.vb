@@ -628,7 +628,7 @@ Partial Public Class clsPurchaseOrder
             typPurchaseOrder._AutoPrintInstruction1 = ""
             typPurchaseOrder._AutoPrintInstruction2 = ""
             Dim dtsInstructions As DataSet = typConnection.dbcConnector.GetDataSet(clsPurchaseOrderInstruction.GetSQL_PurchaseOrderInstruction(typConnection,
-                " WHERE [Active] = 1 AND [IsAutoPrint] = " & CInt(YesNoType.Yes) & " AND [WarehouseID] IN (0, " & typPurchaseOrder.WarehouseID & ") ORDER BY [Sorting], [ID] "))
+                " WHERE [Active] = 1 AND [IsAutoPrint] = " & CInt(YesNoType.Yes) & " AND [WarehouseID] IN (0, @WarehouseID) ORDER BY [Sorting], [ID] "), "Table", New Hashtable From {{"@WarehouseID", typPurchaseOrder.WarehouseID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsInstructions)
                 Case TrueFalseErrorType._Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

@@ -478,10 +478,10 @@ Partial Public Class clsPurchaseOrder
     ''' <summary>
     ''' The first order sSearchClause (its own WHERE) selects; a blank order (ID 0) when none does.
     ''' </summary>
-    Public Shared Function GetPurchaseOrder(ByVal sSearchClause As String, ByVal typConnection As IConnectionVars) As cls_PurchaseOrder
+    Public Shared Function GetPurchaseOrder(ByVal sSearchClause As String, ByVal typConnection As IConnectionVars, Optional ByVal htParameters As Hashtable = Nothing) As cls_PurchaseOrder
         Dim typPurchaseOrder As New cls_PurchaseOrder
         Try
-            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_PurchaseOrder(typConnection, sSearchClause))
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_PurchaseOrder(typConnection, sSearchClause), "Table", htParameters)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType._Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
@@ -496,7 +496,7 @@ Partial Public Class clsPurchaseOrder
 
     ''' <summary>The order with this ID; unless bHeaderOnly with its lines (without batch lines).</summary>
     Public Shared Function GetPurchaseOrder(ByVal lPurchaseOrderID As Long, ByVal typConnection As IConnectionVars, Optional ByVal bHeaderOnly As Boolean = False) As cls_PurchaseOrder
-        Dim typPurchaseOrder As cls_PurchaseOrder = GetPurchaseOrder(" WHERE [ID] = " & lPurchaseOrderID, typConnection)
+        Dim typPurchaseOrder As cls_PurchaseOrder = GetPurchaseOrder(" WHERE [ID] = @ID", typConnection, New Hashtable From {{"@ID", lPurchaseOrderID}})
         If Not bHeaderOnly AndAlso typPurchaseOrder.ID > 0 Then clsPurchaseOrderLine.PopulatePurchaseOrderLines(typPurchaseOrder, typConnection, True)
         Return typPurchaseOrder
     End Function
@@ -506,12 +506,12 @@ Partial Public Class clsPurchaseOrder
     ''' holds its receipt answers (which SavePurchaseOrderAnswers writes back).
     ''' </summary>
     Public Shared Function GetPurchaseOrderDetails(ByVal lPurchaseOrderID As Long, ByVal typConnection As IConnectionVars, Optional ByVal bIncludeAnswers As Boolean = False) As cls_PurchaseOrder
-        Dim typPurchaseOrder As cls_PurchaseOrder = GetPurchaseOrder(" WHERE [ID] = " & lPurchaseOrderID, typConnection)
+        Dim typPurchaseOrder As cls_PurchaseOrder = GetPurchaseOrder(" WHERE [ID] = @ID", typConnection, New Hashtable From {{"@ID", lPurchaseOrderID}})
         Try
             If typPurchaseOrder.ID = 0 Then Return typPurchaseOrder
             clsPurchaseOrderLine.PopulatePurchaseOrderLines(typPurchaseOrder, typConnection, False)
             If bIncludeAnswers Then
-                Dim dtvAnswers As New DataView(typConnection.dbcConnector.GetDataSet(clsPurchaseOrderAnswer.GetSQL_PurchaseOrderAnswer(typConnection, " WHERE [PurchaseOrderID] = " & lPurchaseOrderID)).Tables(0))
+                Dim dtvAnswers As New DataView(typConnection.dbcConnector.GetDataSet(clsPurchaseOrderAnswer.GetSQL_PurchaseOrderAnswer(typConnection, " WHERE [PurchaseOrderID] = @PurchaseOrderID"), "Table", New Hashtable From {{"@PurchaseOrderID", lPurchaseOrderID}}).Tables(0))
                 For Each typLine As cls_PurchaseOrderLine In typPurchaseOrder.PurchaseOrderLines
                     For Each typBatch As cls_PurchaseOrderBatchDetail In typLine.BatchDetailLines
                         dtvAnswers.RowFilter = "PurchaseOrderBatchDetailID = " & typBatch.ID

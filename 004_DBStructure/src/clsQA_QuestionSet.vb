@@ -19,9 +19,9 @@ Public Class clsQA_QuestionSet
             sSQL &= ", [QA_Question].[Code], [QA_Question].[Question], [QA_Question].[AnswerType] "
             sSQL &= " FROM [QA_QuestionSetLine] [QSL] "
             sSQL &= " INNER JOIN [QA_Question] ON [QA_Question].[ID] = [QSL].[QuestionID] "
-            sSQL &= " WHERE [QSL].[QuestionSetID] = " & lQuestionSetID
+            sSQL &= " WHERE [QSL].[QuestionSetID] = @QuestionSetID"
             sSQL &= " ORDER BY [QSL].[LineNo] "
-            dtsQuestions = typConnection.dbcConnector.GetDataSet(sSQL)
+            dtsQuestions = typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@QuestionSetID", lQuestionSetID}})
             If typConnection.dbcConnector.DatasetIsEmpty(dtsQuestions) = TrueFalseErrorType.Error Then
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
             End If

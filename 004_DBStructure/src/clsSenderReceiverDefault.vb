@@ -12,10 +12,10 @@ Public Class clsSenderReceiverDefault
         Dim typDefault As New cls_SenderReceiverDefault
         Try
             Dim sSQL As String = "SELECT * FROM [SenderReceiverDefault] WHERE [Active] = 1" &
-                                 " AND [SenderID] IN (0, " & lSenderID & ") AND [ReceiverID] IN (0, " & lReceiverID & ") AND [DebtorID] IN (0, " & lDebtorID & ")" &
+                                 " AND [SenderID] IN (0, @SenderID) AND [ReceiverID] IN (0, @ReceiverID) AND [DebtorID] IN (0, @DebtorID)" &
                                  " AND ([SenderID] <> 0 OR [ReceiverID] <> 0 OR [DebtorID] <> 0)" &
                                  " ORDER BY [DebtorID] DESC, [SenderID] DESC, [ReceiverID] DESC, [ID]"
-            Dim dtsDefaults As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+            Dim dtsDefaults As DataSet = typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@SenderID", lSenderID}, {"@ReceiverID", lReceiverID}, {"@DebtorID", lDebtorID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDefaults)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

@@ -34,11 +34,11 @@ Public Class clsShift
     ''' <summary>
     ''' All shifts of sCondition, keyed by ID (ascending).
     ''' </summary>
-    Public Shared Function GetAllShifts(ByVal typConnection As IConnectionVars, Optional ByVal sCondition As String = "") As SortedDictionary(Of Long, cls_Shift)
+    Public Shared Function GetAllShifts(ByVal typConnection As IConnectionVars, Optional ByVal sCondition As String = "", Optional ByVal htParameters As Hashtable = Nothing) As SortedDictionary(Of Long, cls_Shift)
         Dim dtsDataset As DataSet
         GetAllShifts = New SortedDictionary(Of Long, cls_Shift)
         Try
-            dtsDataset = typConnection.dbcConnector.GetDataSet(GetSQL_Shift(sCondition, typConnection))
+            dtsDataset = typConnection.dbcConnector.GetDataSet(GetSQL_Shift(sCondition, typConnection), "Table", htParameters)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
@@ -57,7 +57,7 @@ Public Class clsShift
     ''' The shift with that ID, or an empty one when none matches.
     ''' </summary>
     Public Shared Function GetShift(ByVal lShiftID As Long, ByVal typConnection As IConnectionVars) As cls_Shift
-        Dim sdShifts As SortedDictionary(Of Long, cls_Shift) = GetAllShifts(typConnection, " WHERE [ID] = " & lShiftID)
+        Dim sdShifts As SortedDictionary(Of Long, cls_Shift) = GetAllShifts(typConnection, " WHERE [ID] = @ID", New Hashtable From {{"@ID", lShiftID}})
         If sdShifts.ContainsKey(lShiftID) Then Return sdShifts(lShiftID)
         Return New cls_Shift
     End Function
@@ -155,8 +155,8 @@ Public Class clsShift
     ''' </summary>
     Public Shared Function DoesShiftRunOnDayOfWeek(ByVal typShift As cls_Shift, ByVal dtDate As Date, ByVal typConnection As IConnectionVars, Optional ByVal bIsInTransaction As Boolean = False) As Boolean
         Try
-            Dim sSQL As String = " SELECT ISNULL([" & _sDayColumns(CInt(dtDate.DayOfWeek)) & "],0) AS [Runs] FROM [Shift] WHERE [ID] = " & typShift.ID
-            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+            Dim sSQL As String = " SELECT ISNULL([" & _sDayColumns(CInt(dtDate.DayOfWeek)) & "],0) AS [Runs] FROM [Shift] WHERE [ID] = @ID"
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@ID", typShift.ID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

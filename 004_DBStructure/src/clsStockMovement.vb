@@ -78,14 +78,14 @@ Public Class clsStockMovement
     Public Shared Function GetStockMovement(ByVal lStockMovementID As Long, ByVal typConnection As IConnectionVars) As cls_StockMovement
         Dim typStockMovement As New cls_StockMovement
         Try
-            Dim dtsMovement As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_StockMovement(typConnection, " WHERE [ID] = " & lStockMovementID))
+            Dim dtsMovement As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_StockMovement(typConnection, " WHERE [ID] = @ID"), "Table", New Hashtable From {{"@ID", lStockMovementID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsMovement)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 Case TrueFalseErrorType.False
                     typStockMovement = Populate_StockMovement(dtsMovement.Tables(0).Rows(0), typConnection)
                     typStockMovement.StockMovementLines = clsStockMovementLine.GetStockMovementLineList(typStockMovement.ID, typConnection).ToArray
-                    Dim dtsPackages As DataSet = typConnection.dbcConnector.GetDataSet(clsStockMovementPackage.GetSQL_StockMovementPackage(typConnection, " WHERE [StockMovementID] = " & typStockMovement.ID))
+                    Dim dtsPackages As DataSet = typConnection.dbcConnector.GetDataSet(clsStockMovementPackage.GetSQL_StockMovementPackage(typConnection, " WHERE [StockMovementID] = @StockMovementID"), "Table", New Hashtable From {{"@StockMovementID", typStockMovement.ID}})
                     typStockMovement.StockMovementPackages = New List(Of cls_StockMovementPackage)
                     If typConnection.dbcConnector.DatasetIsEmpty(dtsPackages) = TrueFalseErrorType.False Then
                         Dim dtvPackages As New DataView(dtsPackages.Tables(0))

@@ -28,7 +28,7 @@ Public Class clsStockOrderBatchDetail
     ''' </summary>
     Public Shared Function GetStockorderBatchDetails(ByVal lStockOrderID As Long, ByVal typConnection As IConnectionVars, Optional ByVal sGridName As String = "") As DataView
         Try
-            Dim dtsBatches As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_StockOrderBatchDetail(typConnection, " WHERE [StockOrderID] = " & lStockOrderID & " ORDER BY [StockOrderLineID], [ID] "))
+            Dim dtsBatches As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_StockOrderBatchDetail(typConnection, " WHERE [StockOrderID] = @StockOrderID ORDER BY [StockOrderLineID], [ID] "), "Table", New Hashtable From {{"@StockOrderID", lStockOrderID}})
             If typConnection.dbcConnector.DatasetIsEmpty(dtsBatches) = TrueFalseErrorType._Error Then
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 Return Nothing

@@ -15,8 +15,8 @@ Public Class clsStocktake
     Public Shared Function WarehousePrincipal_InStockTake(lWarehouseID As Long, lPrincipalID As Long, typConnection As IConnectionVars) As Boolean
         Try
             Dim sSQL As String = " SELECT COUNT(*) AS [NumRows] FROM [WMS_ProdWHBatchBin] " &
-                                 " WHERE [WarehouseID] = " & lWarehouseID & " AND [PrincipalID] = " & lPrincipalID & " AND [InStockTake] = " & CInt(YesNoType.Yes)
-            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+                                 " WHERE [WarehouseID] = @WarehouseID AND [PrincipalID] = @PrincipalID AND [InStockTake] = " & CInt(YesNoType.Yes)
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@WarehouseID", lWarehouseID}, {"@PrincipalID", lPrincipalID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType._Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

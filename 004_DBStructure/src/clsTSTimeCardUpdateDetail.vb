@@ -39,7 +39,8 @@ Public Class clsTSTimeCardUpdateDetail
     Public Shared Function InsertVALLATRO_TSTimeCardUpdateDetail(ByVal typDetail As cls_VALLATRO_TSTimeCardUpdateDetail, ByVal typConnection As IConnectionVars) As Boolean
         With typDetail
             If Not RunSQL(" INSERT INTO [VALLATRO_TSTimeCardUpdateDetail] ([VALLATRO_TSTimeCardUpdateID], [MFG_TimeCardID], [HoursAdded]) VALUES (" &
-                          .VALLATRO_TSTimeCardUpdateID & ", " & .MFG_TimeCardID & ", " & .HoursAdded.ToString(Globalization.CultureInfo.InvariantCulture) & ") ", typConnection) Then Return False
+                          "@VALLATRO_TSTimeCardUpdateID, @MFG_TimeCardID, @HoursAdded) ", typConnection,
+                          New Hashtable From {{"@VALLATRO_TSTimeCardUpdateID", .VALLATRO_TSTimeCardUpdateID}, {"@MFG_TimeCardID", .MFG_TimeCardID}, {"@HoursAdded", .HoursAdded}}) Then Return False
             .ID = typConnection.dbcConnector.Identity
         End With
         Return True
@@ -47,18 +48,19 @@ Public Class clsTSTimeCardUpdateDetail
 
     Public Shared Function UpdateVALLATRO_TSTimeCardUpdateDetail(ByVal typDetail As cls_VALLATRO_TSTimeCardUpdateDetail, ByVal typConnection As IConnectionVars) As Boolean
         With typDetail
-            Return RunSQL(" UPDATE [VALLATRO_TSTimeCardUpdateDetail] SET [VALLATRO_TSTimeCardUpdateID] = " & .VALLATRO_TSTimeCardUpdateID & ", [MFG_TimeCardID] = " & .MFG_TimeCardID &
-                          ", [HoursAdded] = " & .HoursAdded.ToString(Globalization.CultureInfo.InvariantCulture) & " WHERE [ID] = " & .ID, typConnection)
+            Return RunSQL(" UPDATE [VALLATRO_TSTimeCardUpdateDetail] SET [VALLATRO_TSTimeCardUpdateID] = @VALLATRO_TSTimeCardUpdateID, [MFG_TimeCardID] = @MFG_TimeCardID" &
+                          ", [HoursAdded] = @HoursAdded WHERE [ID] = @ID", typConnection,
+                          New Hashtable From {{"@VALLATRO_TSTimeCardUpdateID", .VALLATRO_TSTimeCardUpdateID}, {"@MFG_TimeCardID", .MFG_TimeCardID}, {"@HoursAdded", .HoursAdded}, {"@ID", .ID}})
         End With
     End Function
 
     Public Shared Function DeleteVALLATRO_TSTimeCardUpdateDetail(ByVal typDetail As cls_VALLATRO_TSTimeCardUpdateDetail, ByVal typConnection As IConnectionVars) As Boolean
-        Return RunSQL(" DELETE FROM [VALLATRO_TSTimeCardUpdateDetail] WHERE [ID] = " & typDetail.ID, typConnection)
+        Return RunSQL(" DELETE FROM [VALLATRO_TSTimeCardUpdateDetail] WHERE [ID] = @ID", typConnection, New Hashtable From {{"@ID", typDetail.ID}})
     End Function
 
-    Private Shared Function RunSQL(ByVal sSQL As String, ByVal typConnection As IConnectionVars) As Boolean
+    Private Shared Function RunSQL(ByVal sSQL As String, ByVal typConnection As IConnectionVars, ByVal htParameters As Hashtable) As Boolean
         Try
-            If typConnection.dbcConnector.ExecSQL(sSQL) Then Return True
+            If typConnection.dbcConnector.ExecSQL(sSQL, htParameters) Then Return True
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)

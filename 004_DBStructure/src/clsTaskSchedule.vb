@@ -17,7 +17,7 @@ Public Class clsTaskSchedule
     Public Shared Function GetTaskSchedule(ByVal eType As eTaskType, ByVal lReferenceID As Long, ByVal typConnection As IConnectionVars, Optional ByVal bLoadDetail As Boolean = True) As cls_TaskSchedule
         Dim typTaskSchedule As New cls_TaskSchedule(eType)
         Try
-            Dim dtsData As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [ID] FROM [TaskSchedule] WHERE [TaskType] = " & CInt(eType) & " AND [ReferenceID] = " & lReferenceID & " ORDER BY [ID] ")
+            Dim dtsData As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [ID] FROM [TaskSchedule] WHERE [TaskType] = @TaskType AND [ReferenceID] = @ReferenceID ORDER BY [ID] ", "Table", New Hashtable From {{"@TaskType", CInt(eType)}, {"@ReferenceID", lReferenceID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsData)
                 Case TrueFalseErrorType._Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
@@ -28,7 +28,7 @@ Public Class clsTaskSchedule
             typTaskSchedule.ID = CLng(dtsData.Tables(0).Rows(0)("ID"))
             If Not bLoadDetail Then Return typTaskSchedule
 
-            Dim dtsGroups As DataSet = typConnection.dbcConnector.GetDataSet(clsTaskScheduleGroups.GetSQL_TaskScheduleGroups(typConnection, " WHERE [TaskScheduleGroups].[TaskScheduleID] = " & typTaskSchedule.ID))
+            Dim dtsGroups As DataSet = typConnection.dbcConnector.GetDataSet(clsTaskScheduleGroups.GetSQL_TaskScheduleGroups(typConnection, " WHERE [TaskScheduleGroups].[TaskScheduleID] = @TaskScheduleID"), "Table", New Hashtable From {{"@TaskScheduleID", typTaskSchedule.ID}})
             If typConnection.dbcConnector.DatasetIsEmpty(dtsGroups) = TrueFalseErrorType._False Then
                 Dim lstGroups As New List(Of cls_TaskScheduleGroups)
                 For iRow As Integer = 0 To dtsGroups.Tables(0).Rows.Count - 1
@@ -37,7 +37,7 @@ Public Class clsTaskSchedule
                 typTaskSchedule.ReportingGroups = lstGroups.ToArray
             End If
 
-            Dim dtsConfig As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [ConfigKey], [ConfigValue] FROM [TaskScheduleConfig] WHERE [TaskScheduleID] = " & typTaskSchedule.ID)
+            Dim dtsConfig As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [ConfigKey], [ConfigValue] FROM [TaskScheduleConfig] WHERE [TaskScheduleID] = @TaskScheduleID", "Table", New Hashtable From {{"@TaskScheduleID", typTaskSchedule.ID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsConfig)
                 Case TrueFalseErrorType._Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

@@ -18,7 +18,7 @@ Public Class clsVALLATRO_Wastage
     ''' </summary>
     Public Shared Function GetVALLATRO_WastageLinesForFormula(ByVal lFormulaID As Long, ByVal typConnection As IConnectionVars) As DataView
         Try
-            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [ID], [FormulaID], [FormulaLineID], [FinishedProductID], [ProductID], ISNULL([Wastage],0) AS [Wastage], ISNULL([TargetAmount],0) AS [TargetAmount], ISNULL([TargetUOMID],0) AS [TargetUOMID] FROM [VALLATRO_Wastage] WHERE [FormulaID] = " & lFormulaID)
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT [ID], [FormulaID], [FormulaLineID], [FinishedProductID], [ProductID], ISNULL([Wastage],0) AS [Wastage], ISNULL([TargetAmount],0) AS [TargetAmount], ISNULL([TargetUOMID],0) AS [TargetUOMID] FROM [VALLATRO_Wastage] WHERE [FormulaID] = @FormulaID", "Table", New Hashtable From {{"@FormulaID", lFormulaID}})
             If typConnection.dbcConnector.DatasetIsEmpty(dtsDataset) = TrueFalseErrorType.Error Then
                 typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 Return New DataView

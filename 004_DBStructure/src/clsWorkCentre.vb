@@ -15,7 +15,7 @@ Public Class clsWorkCentre
 
 #Region "SQL Functions"
 
-    Public Shared Function GetSQL_MFG_WorkCentre(ByVal typConnection As IConnectionVars, Optional ByVal sCondition As String = "") As String
+    Public Shared Function GetSQL_MFG_WorkCentre(ByVal typConnection As IConnectionVars, ByVal htParameters As Hashtable, Optional ByVal sCondition As String = "") As String
         GetSQL_MFG_WorkCentre = ""
         Try
             GetSQL_MFG_WorkCentre = " SELECT "
@@ -29,7 +29,8 @@ Public Class clsWorkCentre
             GetSQL_MFG_WorkCentre &= ", ISNULL([MFG_WorkCentre].[NonSpecificLabour],0) AS [NonSpecificLabour] "
             GetSQL_MFG_WorkCentre &= " FROM [MFG_WorkCentre] "
             GetSQL_MFG_WorkCentre &= " LEFT JOIN [MFG_WorkCentre_ML] ON ([MFG_WorkCentre_ML].[WorkCentreID] = [MFG_WorkCentre].[ID] "
-            GetSQL_MFG_WorkCentre &= " AND [MFG_WorkCentre_ML].[LanguageID] = " & typConnection.chlHandler.Language.CurrentLanguageID & ")"
+            GetSQL_MFG_WorkCentre &= " AND [MFG_WorkCentre_ML].[LanguageID] = @LanguageID)"
+            htParameters("@LanguageID") = typConnection.chlHandler.Language.CurrentLanguageID
             GetSQL_MFG_WorkCentre &= sCondition
         Catch ex As Exception
             GetSQL_MFG_WorkCentre = "EXEC LogCriticalError '" & MethodBase.GetCurrentMethod.Name & "'"
@@ -82,7 +83,7 @@ Public Class clsWorkCentre
         Dim lstWorkCentres As List(Of cls_MFG_WorkCentre)
         GetMFG_WorkCentre = New cls_MFG_WorkCentre
         Try
-            lstWorkCentres = GetMFG_AllWorkCentres(" WHERE [MFG_WorkCentre].[ID] = " & lWorkCentreID, typConnection)
+            lstWorkCentres = GetMFG_AllWorkCentres(" WHERE [MFG_WorkCentre].[ID] = @ID", typConnection, New Hashtable From {{"@ID", lWorkCentreID}})
             If lstWorkCentres.Count > 0 Then GetMFG_WorkCentre = lstWorkCentres(0)
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
@@ -92,11 +93,12 @@ Public Class clsWorkCentre
     ''' <summary>
     ''' The work centres that sCondition (" WHERE ...", appended as is) selects, by Code.
     ''' </summary>
-    Public Shared Function GetMFG_AllWorkCentres(ByVal sCondition As String, ByVal typConnection As IConnectionVars) As List(Of cls_MFG_WorkCentre)
+    Public Shared Function GetMFG_AllWorkCentres(ByVal sCondition As String, ByVal typConnection As IConnectionVars, Optional ByVal htParameters As Hashtable = Nothing) As List(Of cls_MFG_WorkCentre)
         GetMFG_AllWorkCentres = New List(Of cls_MFG_WorkCentre)
         Try
-            Dim sSQL As String = GetSQL_MFG_WorkCentre(typConnection, sCondition) & " ORDER BY [MFG_WorkCentre].[Code] "
-            GetMFG_AllWorkCentres = Populate_MFG_WorkCentreList(typConnection.dbcConnector.GetDataSet(sSQL), typConnection)
+            If htParameters Is Nothing Then htParameters = New Hashtable
+            Dim sSQL As String = GetSQL_MFG_WorkCentre(typConnection, htParameters, sCondition) & " ORDER BY [MFG_WorkCentre].[Code] "
+            GetMFG_AllWorkCentres = Populate_MFG_WorkCentreList(typConnection.dbcConnector.GetDataSet(sSQL, "Table", htParameters), typConnection)
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
@@ -109,7 +111,7 @@ Public Class clsWorkCentre
         Dim dtsDataset As DataSet
         GetMFG_WorkCentreShifts = New List(Of cls_MFG_WorkCentreShift)
         Try
-            dtsDataset = typConnection.dbcConnector.GetDataSet(" SELECT [WorkCentreID], [ShiftID], ISNULL([Preference],0) AS [Preference] FROM [MFG_WorkCentreShift] WHERE [WorkCentreID] = " & lWorkCentreID & " ORDER BY CASE WHEN ISNULL([Preference],0) = 0 THEN 1 ELSE 0 END, [Preference] ")
+            dtsDataset = typConnection.dbcConnector.GetDataSet(" SELECT [WorkCentreID], [ShiftID], ISNULL([Preference],0) AS [Preference] FROM [MFG_WorkCentreShift] WHERE [WorkCentreID] = @WorkCentreID ORDER BY CASE WHEN ISNULL([Preference],0) = 0 THEN 1 ELSE 0 END, [Preference] ", "Table", New Hashtable From {{"@WorkCentreID", lWorkCentreID}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
@@ -137,19 +139,23 @@ Public Class clsWorkCentre
         Try
             Dim dtsDataSet As DataSet
             Dim sSQL As String = " SELECT [ID], [Code], [Description] FROM [MFG_WorkCentre] "
+            Dim htParameters As New Hashtable
 
             Select Case eSearch
                 Case eSearchField.ID
-                    sSQL &= " WHERE [ID] = " & lID
+                    sSQL &= " WHERE [ID] = @ID"
+                    htParameters.Add("@ID", lID)
                 Case eSearchField.Code
-                    sSQL &= " WHERE [Code] = " & chlHandler.DatabaseObject.Str2SQL(sCode)
+                    sSQL &= " WHERE [Code] = @Code"
+                    htParameters.Add("@Code", If(sCode, ""))
                 Case eSearchField.Description
-                    sSQL &= " WHERE [Description] = " & chlHandler.DatabaseObject.Str2SQL(sDescription)
+                    sSQL &= " WHERE [Description] = @Description"
+                    htParameters.Add("@Description", If(sDescription, ""))
                 Case Else
                     Return False
             End Select
 
-            dtsDataSet = chlHandler.DatabaseObject.GetDataSet(sSQL)
+            dtsDataSet = chlHandler.DatabaseObject.GetDataSet(sSQL, "Table", htParameters)
             Select Case chlHandler.DatabaseObject.DatasetIsEmpty(dtsDataSet)
                 Case TrueFalseErrorType.Error
                     chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, chlHandler.DatabaseObject.GetErrorException, MsgBoxStyle.Critical)

@@ -266,7 +266,7 @@ Partial Public Class frmPricing
     Private Sub btnBrowseEffectiveDate_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnBrowseEffectiveDate.Click
         Try
             If _typPricingHeader.ID = 0 Then Exit Sub
-            Dim dtsDates As DataSet = _typConnection.dbcConnector.GetDataSet(clsPricingEffectiveDate.GetSQL_PricingEffectiveDate(_typConnection, " WHERE PricingHeaderID = " & _typPricingHeader.ID & " ORDER BY EffectiveDate DESC"))
+            Dim dtsDates As DataSet = _typConnection.dbcConnector.GetDataSet(clsPricingEffectiveDate.GetSQL_PricingEffectiveDate(_typConnection, " WHERE PricingHeaderID = @PricingHeaderID ORDER BY EffectiveDate DESC"), "Table", New Hashtable From {{"@PricingHeaderID", _typPricingHeader.ID}})
             If _typConnection.dbcConnector.DatasetIsEmpty(dtsDates) <> TrueFalseErrorType.False Then Exit Sub
             Dim mnuDates As New ContextMenuStrip
             For Each drwDate As DataRow In dtsDates.Tables(0).Rows
