@@ -222,7 +222,7 @@ Partial Public Class clsCommonFunctions
         Return sNumberString
     End Function
 
-    Public Shared Function CompleteTransaction(ByVal typConnection As IConnectionVars, ByVal sSQL_Queries As String) As Boolean
+    Public Shared Function CompleteTransaction(ByVal typConnection As IConnectionVars, ByVal sSQL_Queries As String, Optional ByVal htParameters As Hashtable = Nothing) As Boolean
 
         Dim bReturn As Boolean = False
 
@@ -233,7 +233,7 @@ Partial Public Class clsCommonFunctions
                 ' nothing reported.
                 If .BeginTransaction = True Then
                     'Then, spawn the SQL in the SQL Array.
-                    bReturn = .ExecTransaction(sSQL_Queries)
+                    bReturn = .ExecTransaction(sSQL_Queries, htParameters)
                     'If Valid Data, do the update.....
                     If bReturn = True Then bReturn = .CommitTransaction
 

@@ -45,7 +45,7 @@ Public Class clsConsignmentLine
                     For Each drwLine As DataRow In dtsLines.Tables(0).Rows
                         Dim typLine As cls_TMS_ConsignmentLine = Populate_TMS_ConsignmentLine(drwLine, typConnection)
                         If bItemLines AndAlso eTable <> EnumConsignmentLineTable.ConsignmentTemplateLine Then
-                            typLine.CNItemLines = clsCNItemLine.GetTMS_CNItemLineList(" WHERE [ConsignmentLineID] = " & typLine.ID, typConnection)
+                            typLine.CNItemLines = clsCNItemLine.GetTMS_CNItemLineList(" WHERE [ConsignmentLineID] = @ConsignmentLineID", typConnection, New Hashtable From {{"@ConsignmentLineID", typLine.ID}})
                         End If
                         lstLines.Add(typLine)
                     Next

@@ -143,10 +143,10 @@ Public Class clsEmailLogLines
     Public Shared Function UpdateEmailLogLine_StatusAndGroupStatus(ByVal lEmailLogLineID As Long, ByVal eStatus As EnumEmailLogDetailStatus, ByVal typConnection As IConnectionVars) As Boolean
         Dim lStatusID As Long = StatusID(eStatus, typConnection)
         Dim sSQL As String = ""
-        sSQL = " UPDATE [EmailLogLines] SET [StatusID] = " & lStatusID & ", [LastUpdated] = GETDATE(), [LastUserID] = " & typConnection.chlHandler.UserID & " WHERE [ID] = " & lEmailLogLineID & vbCrLf
-        sSQL &= " UPDATE [EmailLogLines] SET [GroupStatusID] = " & lStatusID & " WHERE [ID] = " & lEmailLogLineID
-        sSQL &= " OR ([GroupID] > 0 AND [GroupID] = (SELECT [GroupID] FROM [EmailLogLines] WHERE [ID] = " & lEmailLogLineID & ")) " & vbCrLf
-        Return clsCommonFunctions.CompleteTransaction(typConnection, sSQL)
+        sSQL = " UPDATE [EmailLogLines] SET [StatusID] = @StatusID, [LastUpdated] = GETDATE(), [LastUserID] = @LastUserID WHERE [ID] = @ID" & vbCrLf
+        sSQL &= " UPDATE [EmailLogLines] SET [GroupStatusID] = @StatusID WHERE [ID] = @ID"
+        sSQL &= " OR ([GroupID] > 0 AND [GroupID] = (SELECT [GroupID] FROM [EmailLogLines] WHERE [ID] = @ID)) " & vbCrLf
+        Return clsCommonFunctions.CompleteTransaction(typConnection, sSQL, New Hashtable From {{"@StatusID", lStatusID}, {"@LastUserID", typConnection.chlHandler.UserID}, {"@ID", lEmailLogLineID}})
     End Function
 
     ''' <summary>The SQL that puts lines (sLineCondition selects them) and their addresses back to Waiting, so they are sent again.</summary>

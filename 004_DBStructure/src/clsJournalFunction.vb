@@ -79,9 +79,10 @@ Public Class clsJournalFunction
     Public Shared Function SetJournalStatus(ByVal lJournalID As Long, ByVal lStatusID As Long, ByVal typConnection As IConnectionVars, Optional ByVal lReverseJournalID As Long = 0, Optional ByVal bWithinTxn As Boolean = False) As Boolean
         Try
             Dim sSQL As String = clsJournalHeader.GetSQL_UpdateJournalStatus(lJournalID, lStatusID, typConnection)
-            If lReverseJournalID > 0 Then sSQL &= " UPDATE [FMS_JournalHeader] SET [ReverseJournalReferenceID] = " & lReverseJournalID & " WHERE [ID] = " & lJournalID & " " & vbNewLine
-            If bWithinTxn Then Return typConnection.dbcConnector.ExecTransaction(sSQL)
-            Return clsCommonFunctions.CompleteTransaction(typConnection, sSQL)
+            Dim htParameters As New Hashtable From {{"@ReverseJournalID", lReverseJournalID}, {"@JournalID", lJournalID}}
+            If lReverseJournalID > 0 Then sSQL &= " UPDATE [FMS_JournalHeader] SET [ReverseJournalReferenceID] = @ReverseJournalID WHERE [ID] = @JournalID " & vbNewLine
+            If bWithinTxn Then Return typConnection.dbcConnector.ExecTransaction(sSQL, htParameters)
+            Return clsCommonFunctions.CompleteTransaction(typConnection, sSQL, htParameters)
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try

@@ -104,14 +104,15 @@ Public Class clsMFGJobProcess
         Try
             If typProcess.OriginalProductID = 0 Then typProcess.OriginalProductID = typProcess.ProductID
             typProcess.ProductID = lNewProductID
-            Dim sSQL As String = " UPDATE [MFG_JobProcess] SET [ProductID] = " & lNewProductID
-            sSQL &= ", [OriginalProductID] = " & typProcess.OriginalProductID
-            sSQL &= ", [SubstituteProductColourObjectID] = " & typProcess.SubstituteProductColourObjectID
-            sSQL &= " WHERE [ID] = " & typProcess.ID
+            Dim sSQL As String = " UPDATE [MFG_JobProcess] SET [ProductID] = @ProductID"
+            sSQL &= ", [OriginalProductID] = @OriginalProductID"
+            sSQL &= ", [SubstituteProductColourObjectID] = @SubstituteProductColourObjectID"
+            sSQL &= " WHERE [ID] = @ID"
+            Dim htParameters As New Hashtable From {{"@ProductID", lNewProductID}, {"@OriginalProductID", typProcess.OriginalProductID}, {"@SubstituteProductColourObjectID", typProcess.SubstituteProductColourObjectID}, {"@ID", typProcess.ID}}
             If bWithinTxn Then
-                bResult = typConnection.dbcConnector.ExecTransaction(sSQL)
+                bResult = typConnection.dbcConnector.ExecTransaction(sSQL, htParameters)
             Else
-                bResult = clsCommonFunctions.CompleteTransaction(typConnection, sSQL)
+                bResult = clsCommonFunctions.CompleteTransaction(typConnection, sSQL, htParameters)
             End If
             If bResult AndAlso Not bDoNotUpdateCommitments Then
                 Dim objJob As New clsMFGJob(typConnection)

@@ -14,9 +14,10 @@ Public Class clsPayroll_BAS
     ''' </summary>
     Public Shared Function CancelManualBAS(ByVal typJournal As cls_FMS_JournalHeader, ByVal typConnection As IConnectionVars, ByVal bWithinTxn As Boolean) As Boolean
         Try
-            Dim sSQL As String = " DELETE FROM [FMS_BAS_ManualEntry] WHERE [DocNo] = " & typConnection.dbcConnector.Str2SQL("Journal No. " & typJournal.JournalNo) & " "
-            If bWithinTxn Then Return typConnection.dbcConnector.ExecTransaction(sSQL)
-            Return clsCommonFunctions.CompleteTransaction(typConnection, sSQL)
+            Dim sSQL As String = " DELETE FROM [FMS_BAS_ManualEntry] WHERE [DocNo] = @DocNo "
+            Dim htParameters As New Hashtable From {{"@DocNo", "Journal No. " & typJournal.JournalNo}}
+            If bWithinTxn Then Return typConnection.dbcConnector.ExecTransaction(sSQL, htParameters)
+            Return clsCommonFunctions.CompleteTransaction(typConnection, sSQL, htParameters)
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try

@@ -219,7 +219,7 @@ Partial Public Class clsProduct
             If lstProducts.Count = 0 Then Return typProduct
             typProduct = lstProducts(0)
             If Not bProductOnly Then
-                typProduct.AlternateUnitOfMeasures = clsProdAltUOM.GetProductUnitsOfMeasure(typConnection, " WHERE [ProductID] = " & typProduct.ID).ToArray
+                typProduct.AlternateUnitOfMeasures = clsProdAltUOM.GetProductUnitsOfMeasure(typConnection, " WHERE [ProductID] = @ProductID", "", New Hashtable From {{"@ProductID", typProduct.ID}}).ToArray
                 typProduct.Allergens = clsProductAllergen.GetProductAllergenList(" WHERE [ProductID] = " & typProduct.ID, typConnection)
             End If
         Catch ex As Exception
@@ -238,7 +238,7 @@ Partial Public Class clsProduct
             lstProducts = Populate_ProductList(typConnection, typConnection.dbcConnector.GetDataSet(GetSQL_Product(typConnection, sCondition, bGetImage)), 0, bGetImage)
             If Not bProductOnly Then
                 For Each typProduct As cls_Product In lstProducts
-                    typProduct.AlternateUnitOfMeasures = clsProdAltUOM.GetProductUnitsOfMeasure(typConnection, " WHERE [ProductID] = " & typProduct.ID).ToArray
+                    typProduct.AlternateUnitOfMeasures = clsProdAltUOM.GetProductUnitsOfMeasure(typConnection, " WHERE [ProductID] = @ProductID", "", New Hashtable From {{"@ProductID", typProduct.ID}}).ToArray
                 Next
             End If
         Catch ex As Exception

@@ -366,7 +366,7 @@ Public Class clsPurchaseOrderLine
                 Dim dDifference As Double = typLine.SOHQtyOrdered - typLine.SOHQtyReceived
                 If typLine.ProductID <= 0 OrElse typLine._NonInventory <> 0 OrElse dDifference = 0 Then Continue For
                 If bReverse Then dDifference = -dDifference
-                Dim typProdWH As cls_WMS_ProdWH = clsProductWarehouse.GetWMS_ProdWH(typConnection, " WHERE PrincipalID = -1 AND WarehouseID = " & lSendingWarehouseID & " AND ProductID = " & typLine.ProductID, False)
+                Dim typProdWH As cls_WMS_ProdWH = clsProductWarehouse.GetWMS_ProdWH(typConnection, " WHERE PrincipalID = -1 AND WarehouseID = @WarehouseID AND ProductID = @ProductID", False, New Hashtable From {{"@WarehouseID", lSendingWarehouseID}, {"@ProductID", typLine.ProductID}})
                 lstTransactions.Add(New cls_WMS_StockTransaction With {
                     .PrincipalID = typPurchaseOrder.PrincipalID, .ProductID = typLine.ProductID, .WarehouseID = lSendingWarehouseID, .BinLocationID = typProdWH.BinLocationID,
                     .Qty = CDec(dDifference), .TransactionQty = If(typLine._UOMConvQty = 0, dDifference, dDifference / typLine._UOMConvQty), .UOMID = typLine.ProductUOMID,

@@ -983,7 +983,7 @@ Partial Public Class clsTMS_Manifest
     Private Shared Function GenerateBarcodeRecordsFromConsignmentScan(ByVal lConsignmentID As Long, ByVal typBSL As cls_BarcodeScanLog, ByVal typConnection As IConnectionVars) As List(Of Long)
         Dim lstPlanningIDs As New List(Of Long)
         Try
-            Dim lstItems As List(Of cls_TMS_CNItemLine) = clsCNItemLine.GetTMS_CNItemLineList(" WHERE [ConsignmentLineID] IN (SELECT [ID] FROM [TMS_ConsignmentLine] WHERE [ConsignmentID] = " & lConsignmentID & ")", typConnection)
+            Dim lstItems As List(Of cls_TMS_CNItemLine) = clsCNItemLine.GetTMS_CNItemLineList(" WHERE [ConsignmentLineID] IN (SELECT [ID] FROM [TMS_ConsignmentLine] WHERE [ConsignmentID] = @ConsignmentID)", typConnection, New Hashtable From {{"@ConsignmentID", lConsignmentID}})
             Dim lstBarcodes As New List(Of String)
             If lstItems.Count = 0 Then
                 lstBarcodes.Add(typBSL.Barcode)
