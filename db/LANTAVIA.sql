@@ -3035,3 +3035,25 @@ CREATE TABLE [FMS_CreditorInvoiceDist] (
     [CurrencyID] bigint NOT NULL DEFAULT 0
 )
 GO
+
+-- ---------------------------------------------------------------- Business-layer jobs 24 to 28 (004_DBStructure)
+
+-- Transport: consignments, manifests, freight
+-- @@ job24 tables
+
+
+-- Warehouse: stock, bins, orders
+-- @@ job25 tables
+
+
+-- Finance: invoices, journals, GL
+-- @@ job26 tables
+
+
+-- Manufacturing: BOM, jobs, batch cards
+-- @@ job27 tables
+
+
+-- Messaging and integration: e-mail, notifications, imports
+-- @@ job28 tables
+
