@@ -3048,6 +3048,106 @@ GO
 
 -- Finance: invoices, journals, GL
 -- @@ job26 tables
+-- The company's own details, one row (clsCompanyInfo); OperCurrencyID is the operating currency
+-- that journal posting books as currency 0.
+CREATE TABLE [CompanyInfo] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Name] nvarchar(255) NULL,
+    [TradingName] nvarchar(255) NULL,
+    [PostalAddressID] bigint NOT NULL DEFAULT 0,
+    [PostalContact] nvarchar(255) NULL,
+    [OperationAddressID] bigint NOT NULL DEFAULT 0,
+    [OperationContact] nvarchar(255) NULL,
+    [TelephoneNo] nvarchar(50) NULL,
+    [FaxNo] nvarchar(50) NULL,
+    [EmailAddress] nvarchar(255) NULL,
+    [ABN] nvarchar(50) NULL,
+    [WebAddress] nvarchar(255) NULL,
+    [LastUpdated] datetime NULL,
+    [UpdatedByID] bigint NOT NULL DEFAULT 0,
+    [GSTTypeID] bigint NOT NULL DEFAULT 0,
+    [CompBranch] nvarchar(255) NULL,
+    [BankAccountID] bigint NOT NULL DEFAULT 0,
+    [OperCurrencyID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+-- GL balances that journal posting moves (clsJournalPosting, clsGLMonthlyMovement,
+-- clsGLYearlyMovement), and the budgets that the budget import sets (clsImport, clsGLBudget).
+CREATE TABLE [FMS_GL_MonthlyMovement] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [GLPeriodID] bigint NOT NULL DEFAULT 0,
+    [GLAccountID] bigint NOT NULL DEFAULT 0,
+    [GLLocationID] bigint NOT NULL DEFAULT 0,
+    [CurrencyID] bigint NOT NULL DEFAULT 0,
+    [MTDMovementAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [EOYMovementAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [BudgetAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [RevisedAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [Revised] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_GL_YearlyMovement] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [GLYearID] bigint NOT NULL DEFAULT 0,
+    [GLAccountID] bigint NOT NULL DEFAULT 0,
+    [GLLocationID] bigint NOT NULL DEFAULT 0,
+    [CurrencyID] bigint NOT NULL DEFAULT 0,
+    [YTDMovementAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [EOYMovementAmount] decimal(18,6) NOT NULL DEFAULT 0
+)
+GO
+
+-- Journal review statuses (eJournalReviewProcessStatus) and journal types (eJournalType), each
+-- with its enum value as Code and NumField1, as the journal classes look them up; the posting
+-- batch number series (clsAutoNumber.JournalPosting_BatchNo: NumField1 digits from NumField2,
+-- over [FMS_JournalHeader].[BatchNo]); the messages journal posting shows.
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('JOURNAL_REVIEW_PROCESS_STATUS', '0', 'Cancelled', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('JOURNAL_REVIEW_PROCESS_STATUS', '1', 'Entered', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('JOURNAL_REVIEW_PROCESS_STATUS', '2', 'Approved', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('JOURNAL_REVIEW_PROCESS_STATUS', '3', 'Posted', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('JOURNAL_REVIEW_PROCESS_STATUS', '4', 'Imported', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('JOURNAL_REVIEW_PROCESS_STATUS', '5', 'Corrected', 5)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('JOURNAL_REVIEW_PROCESS_STATUS', '6', 'Correcting', 6)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('JOURNAL_REVIEW_PROCESS_STATUS', '7', 'Correcting Posted', 7)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('JOURNAL_REVIEW_PROCESS_STATUS', '8', 'New Unidentified Document', 8)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('JOURNAL_REVIEW_PROCESS_STATUS', '9', 'New Identified Document', 9)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('JOURNAL_REVIEW_PROCESS_STATUS', '10', 'Preview', 10)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('JOURNAL_REVIEW_PROCESS_STATUS', '11', 'Manual Correction Passed', 11)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('JOURNAL_TYPE', '1', 'Debtors Invoices', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('JOURNAL_TYPE', '2', 'Creditor Payments', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('JOURNAL_TYPE', '3', 'Standing Journal', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('JOURNAL_TYPE', '4', 'Reverse Journal', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('JOURNAL_TYPE', '5', 'Cash Receipt', 5)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('JOURNAL_TYPE', '6', 'Debtors Journal', 6)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('JOURNAL_TYPE', '7', 'General Journal', 7)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('JOURNAL_TYPE', '8', 'Creditor Invoices', 8)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('JOURNAL_TYPE', '9', 'Creditors Journal', 9)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('JOURNAL_TYPE', '10', 'Year End', 10)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('JOURNAL_TYPE', '11', 'General Journal Reverse', 11)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('JOURNAL_TYPE', '12', 'Debtor Adjustment Note', 12)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('JOURNAL_TYPE', '13', 'Creditor Adjustment Note', 13)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('JOURNAL_TYPE', '14', 'Reconciliation Extra', 14)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('JOURNAL_TYPE', '15', 'Payroll Journal', 15)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('JOURNAL_TYPE', '16', 'Payroll Journal Reverse', 16)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('JOURNAL_TYPE', '17', 'Prompt Payment', 17)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('JOURNAL_TYPE', '18', 'Asset Depreciation', 18)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('JOURNAL_TYPE', '19', 'Tax Journal', 19)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('JOURNAL_TYPE', '20', 'Inventory', 20)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('JOURNAL_TYPE', '21', 'Bank Reconciliation', 21)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('JOURNAL_TYPE', '22', 'Manual BAS', 22)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('JOURNAL_TYPE', '23', 'Cashbook Imports', 23)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('JOURNAL_TYPE', '24', 'Cashbook Payments', 24)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('JOURNAL_TYPE', '25', 'End Of Journal Review', 25)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3], [TextField4])
+    VALUES ('AUTO_NUMBER', 'JOURNAL_POSTING_BATCHNO', 'Journal posting batch number', 8, 1, 'FMS_JournalHeader', 'BatchNo', '', '')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsJournalPosting_1', 'Journal %V1% does not balance (total %V2%) and was not posted.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsJournalPosting_2', 'Journal %V1%: there is no BAS period for %V2%.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsJournalPosting_3', 'Journal %V1%, line %V2%: the GL account is not valid.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsJournalPosting_4', 'Journal %V1%, line %V2%: the GL location is not valid.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsJournalPosting_5', 'Journal %V1%, line %V2%: the amount has more than two decimals.')
+GO
 
 
 -- Manufacturing: BOM, jobs, batch cards
