@@ -3149,6 +3149,217 @@ INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsJournalPosting_4', 
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsJournalPosting_5', 'Journal %V1%, line %V2%: the amount has more than two decimals.')
 GO
 
+-- Debtor invoices and credit notes (clsInvoiceHeader) and their posting to the debtors ledger
+-- (clsInvoiceUpdate): the debtor transaction, the debtor's monthly and yearly movements and the
+-- BAS (tax report) details of the BAS period of the invoice date.
+CREATE TABLE [FMS_InvoiceHeader] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [InvoiceNo] nvarchar(50) NULL,
+    [InvoiceRunID] bigint NOT NULL DEFAULT 0,
+    [Type_InvCred] bigint NOT NULL DEFAULT 0,
+    [CreditNotesInvoiceID] bigint NOT NULL DEFAULT 0,
+    [CustID] bigint NOT NULL DEFAULT 0,
+    [CustCode] nvarchar(255) NULL,
+    [CustName] nvarchar(255) NULL,
+    [CustContact] nvarchar(255) NULL,
+    [CustAddrID] bigint NOT NULL DEFAULT 0,
+    [SenderID] bigint NOT NULL DEFAULT 0,
+    [SenderAddrID] bigint NOT NULL DEFAULT 0,
+    [SenderCode] nvarchar(255) NULL,
+    [ReceiverID] bigint NOT NULL DEFAULT 0,
+    [ReceiverAddrID] bigint NOT NULL DEFAULT 0,
+    [ReceiverCode] nvarchar(255) NULL,
+    [TotalAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalTax] decimal(18,6) NOT NULL DEFAULT 0,
+    [SubTotal] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalExtras] decimal(18,6) NOT NULL DEFAULT 0,
+    [ConsolidateInv] int NOT NULL DEFAULT 0,
+    [PrintingLayoutID] bigint NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [LanguageID] bigint NOT NULL DEFAULT 0,
+    [DateField1] datetime NULL, [DateField2] datetime NULL, [DateField3] datetime NULL,
+    [InvoiceUpdated] int NOT NULL DEFAULT 0,
+    [InvoicePrintedFlag] int NOT NULL DEFAULT 0,
+    [IsDistributed] int NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [GLPeriodID] bigint NOT NULL DEFAULT 0,
+    [TaxReported] decimal(18,6) NOT NULL DEFAULT 0,
+    [InvoiceMinimum] decimal(18,6) NOT NULL DEFAULT 0,
+    [CancelledUserID] bigint NOT NULL DEFAULT 0,
+    [CancelledDate] datetime NULL,
+    [WasExported] int NOT NULL DEFAULT 0,
+    [CancelReasonID] bigint NOT NULL DEFAULT 0,
+    [ReplacementDetailID] bigint NOT NULL DEFAULT 0,
+    [CurrencyID] bigint NOT NULL DEFAULT 0,
+    [ExchangeRate] float NOT NULL DEFAULT 0,
+    [ScheduledStartDate] datetime NULL,
+    [IntervalID] bigint NOT NULL DEFAULT 0,
+    [TemplateID] bigint NOT NULL DEFAULT 0,
+    [TextField1] nvarchar(255) NULL, [TextField2] nvarchar(255) NULL, [TextField3] nvarchar(255) NULL,
+    [TextField4] nvarchar(255) NULL, [TextField5] nvarchar(255) NULL, [TextField6] nvarchar(255) NULL,
+    [TextField7] nvarchar(255) NULL, [TextField8] nvarchar(255) NULL, [TextField9] nvarchar(255) NULL,
+    [TextField10] nvarchar(255) NULL, [TextField11] nvarchar(255) NULL, [TextField12] nvarchar(255) NULL,
+    [TextField13] nvarchar(255) NULL, [TextField14] nvarchar(255) NULL, [TextField15] nvarchar(255) NULL,
+    [NumField1] float NOT NULL DEFAULT 0, [NumField2] float NOT NULL DEFAULT 0, [NumField3] float NOT NULL DEFAULT 0,
+    [NumField4] float NOT NULL DEFAULT 0, [NumField5] float NOT NULL DEFAULT 0, [NumField6] float NOT NULL DEFAULT 0,
+    [NumField7] float NOT NULL DEFAULT 0, [NumField8] float NOT NULL DEFAULT 0, [NumField9] float NOT NULL DEFAULT 0,
+    [NumField10] float NOT NULL DEFAULT 0,
+    [FlagField1] int NOT NULL DEFAULT 0, [FlagField2] int NOT NULL DEFAULT 0, [FlagField3] int NOT NULL DEFAULT 0,
+    [GUID] nvarchar(50) NULL
+)
+GO
+
+CREATE TABLE [FMS_DebtorTransaction] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TransactionTypeID] bigint NOT NULL DEFAULT 0,
+    [DocumentTypeID] bigint NOT NULL DEFAULT 0,
+    [DocumentReferenceID] bigint NOT NULL DEFAULT 0,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [OriginalDate] datetime NULL,
+    [RecordDate] datetime NULL,
+    [TransactionDate] datetime NULL,
+    [TransactionAmount] float NOT NULL DEFAULT 0,
+    [DueDate] datetime NULL,
+    [GLPeriodID] bigint NOT NULL DEFAULT 0,
+    [OriginalAmount] float NOT NULL DEFAULT 0,
+    [OpeningBalanceAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [ClosingBalanceAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [PaymentTypeID] bigint NOT NULL DEFAULT 0,
+    [PaymentReferenceID] bigint NOT NULL DEFAULT 0,
+    [GLPeriodID_FullyPaid_Allocated] bigint NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [AutoAllocation] int NOT NULL DEFAULT 0,
+    [HideOnStatement] int NOT NULL DEFAULT 0,
+    [ShownOnStatement] bigint NOT NULL DEFAULT 0,
+    [IsReversed] int NOT NULL DEFAULT 0,
+    [CurrencyID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_DebtorMonthlyMovement] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [GLPeriodID] bigint NOT NULL DEFAULT 0,
+    [CurrencyID] bigint NOT NULL DEFAULT 0,
+    [MTDInvoices] decimal(18,6) NOT NULL DEFAULT 0,
+    [MTDCredits] decimal(18,6) NOT NULL DEFAULT 0,
+    [MTDSettlementDiscounts] decimal(18,6) NOT NULL DEFAULT 0,
+    [MTDReceipts] decimal(18,6) NOT NULL DEFAULT 0,
+    [MTDJournals] decimal(18,6) NOT NULL DEFAULT 0,
+    [MTDSales] decimal(18,6) NOT NULL DEFAULT 0,
+    [MTDAdjustments] decimal(18,6) NOT NULL DEFAULT 0,
+    [MTDWithholdingTax] decimal(18,6) NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_DebtorYearlyMovement] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [GLYearID] bigint NOT NULL DEFAULT 0,
+    [CurrencyID] bigint NOT NULL DEFAULT 0,
+    [YTDInvoices] decimal(18,6) NOT NULL DEFAULT 0,
+    [YTDCredits] decimal(18,6) NOT NULL DEFAULT 0,
+    [YTDSettlementDiscounts] decimal(18,6) NOT NULL DEFAULT 0,
+    [YTDReceipts] decimal(18,6) NOT NULL DEFAULT 0,
+    [YTDJournals] decimal(18,6) NOT NULL DEFAULT 0,
+    [YTDSales] decimal(18,6) NOT NULL DEFAULT 0,
+    [YTDAdjustments] decimal(18,6) NOT NULL DEFAULT 0,
+    [YTDWithholdingTax] decimal(18,6) NOT NULL DEFAULT 0,
+    [CurrentBalance] decimal(18,6) NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_BAS_Calendar] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PeriodStartDate] datetime NULL,
+    [PeriodEndDate] datetime NULL,
+    [StatusID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_BAS_Detail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BASPeriodID] bigint NOT NULL DEFAULT 0,
+    [BASCategoryID] bigint NOT NULL DEFAULT 0,
+    [DocTypeID] bigint NOT NULL DEFAULT 0,
+    [DocID] bigint NOT NULL DEFAULT 0,
+    [DocDate] datetime NULL,
+    [RefCode] nvarchar(255) NULL,
+    [RefName] nvarchar(255) NULL,
+    [NetAmount] float NOT NULL DEFAULT 0,
+    [GSTAmount] float NOT NULL DEFAULT 0,
+    [GrossAmount] float NOT NULL DEFAULT 0
+)
+GO
+
+-- The lists invoice posting reads, each with its enum value as Code and NumField1: invoice
+-- statuses (eInvoiceStatus), invoice record types (eInvoiceRecordType), debtor transaction types
+-- (eDebtorTransactionRecordType), document reference types (eDocumentReferenceType) and the GL and
+-- BAS period statuses (eGL_Period_Status); the message of an invoice left in a closed period.
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INVOICE_STATUS', '0', 'Entered', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INVOICE_STATUS', '1', 'Updated', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INVOICE_STATUS', '2', 'Distributed', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INVOICE_STATUS', '3', 'Cancelled', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INVOICE_STATUS', '4', 'Reserved', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INVOICE_RECORD_TYPE', '1', 'Invoice', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INVOICE_RECORD_TYPE', '2', 'Credit Note', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INVOICE_RECORD_TYPE', '3', 'Quote', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INVOICE_RECORD_TYPE', '4', 'Service Invoice', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INVOICE_RECORD_TYPE', '5', 'Service Credit Note', 5)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INVOICE_RECORD_TYPE', '6', 'Invoice Template', 6)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DEBTOR_TXN_RECORD_TYPE', '1', 'Invoice', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DEBTOR_TXN_RECORD_TYPE', '2', 'Journal', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DEBTOR_TXN_RECORD_TYPE', '3', 'Receipt', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DEBTOR_TXN_RECORD_TYPE', '4', 'Credit', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DEBTOR_TXN_RECORD_TYPE', '5', 'Settlement Discount', 5)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DEBTOR_TXN_RECORD_TYPE', '6', 'Debtor Journal', 6)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DEBTOR_TXN_RECORD_TYPE', '7', 'Initial Loading', 7)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DEBTOR_TXN_RECORD_TYPE', '8', 'Withholding Tax', 8)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DEBTOR_TXN_RECORD_TYPE', '9', 'Reverse Invoice Update', 9)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DEBTOR_TXN_RECORD_TYPE', '10', 'Reverse Credit Update', 10)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DEBTOR_TXN_RECORD_TYPE', '11', 'Adjustment', 11)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DOCUMENT_REF_TYPE', '1', 'Debtor Invoice', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DOCUMENT_REF_TYPE', '2', 'Journal', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DOCUMENT_REF_TYPE', '3', 'Debtor Receipt', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DOCUMENT_REF_TYPE', '4', 'Credit', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DOCUMENT_REF_TYPE', '5', 'Unallocated Cash', 5)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DOCUMENT_REF_TYPE', '6', 'Unallocated Discount', 6)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DOCUMENT_REF_TYPE', '7', 'Creditor Payment', 7)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DOCUMENT_REF_TYPE', '8', 'Creditor Invoice', 8)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DOCUMENT_REF_TYPE', '9', 'Unallocated Payment', 9)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DOCUMENT_REF_TYPE', '10', 'Creditor Adjustment Note', 10)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DOCUMENT_REF_TYPE', '11', 'Creditor Journal', 11)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DOCUMENT_REF_TYPE', '12', 'Debtor Journal', 12)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DOCUMENT_REF_TYPE', '13', 'Debtor Initial Loading', 13)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DOCUMENT_REF_TYPE', '14', 'Creditor Initial Loading', 14)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DOCUMENT_REF_TYPE', '15', 'Reconciliation Extra', 15)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DOCUMENT_REF_TYPE', '16', 'Prompt Payment', 16)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DOCUMENT_REF_TYPE', '17', 'Asset Depreciation', 17)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DOCUMENT_REF_TYPE', '18', 'Manual Entry', 18)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DOCUMENT_REF_TYPE', '19', 'Creditor Payment Auto EFT', 19)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DOCUMENT_REF_TYPE', '20', 'Debtor Unallocated Adjustment', 20)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DOCUMENT_REF_TYPE', '21', 'Creditor Unallocated Adjustment', 21)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DOCUMENT_REF_TYPE', '22', 'Sales Order', 22)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DOCUMENT_REF_TYPE', '23', 'Sales Order Transfer', 23)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DOCUMENT_REF_TYPE', '24', 'Purchase Order Received', 24)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DOCUMENT_REF_TYPE', '25', 'Purchase Order Transfer', 25)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DOCUMENT_REF_TYPE', '26', 'Stock Adjustment', 26)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DOCUMENT_REF_TYPE', '27', 'Stocktake', 27)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DOCUMENT_REF_TYPE', '28', 'Stock Movement', 28)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DOCUMENT_REF_TYPE', '29', 'Stock Revaluation', 29)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DOCUMENT_REF_TYPE', '30', 'Purchase Order Invoiced', 30)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DOCUMENT_REF_TYPE', '31', 'Bank Deposit', 31)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DOCUMENT_REF_TYPE', '32', 'Creditor', 32)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DOCUMENT_REF_TYPE', '33', 'Cash Journal', 33)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('GL_PERIOD_STATUS', '0', 'Future', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('GL_PERIOD_STATUS', '1', 'Open', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('GL_PERIOD_STATUS', '2', 'Closed', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_PERIOD_STATUS', '0', 'Future', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_PERIOD_STATUS', '1', 'Open', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_PERIOD_STATUS', '2', 'Closed', 2)
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmInvoiceUpdate_PeriodClosed', 'Invoice %V1% was not updated: its GL period is closed for debtors invoicing.')
+GO
+
 
 -- Manufacturing: BOM, jobs, batch cards
 -- @@ job27 tables

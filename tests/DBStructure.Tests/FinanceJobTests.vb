@@ -3,28 +3,17 @@ Imports LANTAVIA.Entities
 Imports LANTAVIA.Enums
 
 ''' <summary>
-''' Finance (job 26): general journals saved and posted to the GL's monthly and yearly movements.
+''' Finance (job 26): general journals saved and posted to the GL's monthly and yearly movements;
+''' debtor invoices and credit notes saved and posted to the debtors ledger.
 ''' </summary>
 Public Class FinanceJobTests
 
     <Fact>
     Public Sub PostJournal_MovesTheGLOnce_LeavesAnUnbalancedJournalUnposted_AndReverseBacksItOut()
-        Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
-        For Each sFile As String In {".sqlite", ".sqlite-wal", ".sqlite-shm"}
-            File.Delete(Path.Combine(Environment.CurrentDirectory, "FinanceJobTest" & sFile))
-        Next
-        Dim typServerInfo As New IniFile.cls_ServerInfo
-        typServerInfo.Databases.Add(New IniFile.cls_Database With {.ClientIPAddress = "127.0.0.1", .DatabaseName = "FinanceJobTest"})
-        Assert.True(New IniFile.Processor(New CentralHandlerLibrary.Handler("Test", True, 0, False, "", "")).WriteIniFile(typServerInfo))
-        Assert.True(Mod_Start.Initialise())
-        gchlHandler.SuppressMessages = True
+        StartWithNewDatabase("FinanceJobTest")
 
-        ' The GL set-up a user enters first: a year with one period, two accounts, a location.
+        ' The GL set-up a user enters first (beside the year and its periods): two accounts, a location.
         With gtypConnection.dbcConnector
-            Assert.True(.ExecSQL("INSERT INTO [FMS_GL_Year] ([Code], [StartDate], [EndDate]) VALUES ('FY27', @Start, @End)",
-                                 New Hashtable From {{"@Start", #7/1/2026#}, {"@End", #6/30/2027#}}))
-            Assert.True(.ExecSQL("INSERT INTO [FMS_GL_Calendar] ([YearID], [GLPeriod], [PeriodName], [PeriodStartDate], [PeriodEndDate]) VALUES (1, '06', 'December', @Start, @End)",
-                                 New Hashtable From {{"@Start", #12/1/2026#}, {"@End", #12/31/2026#}}))
             For Each sAccountNo As String In {"1000", "4000"}
                 Assert.True(.ExecSQL("INSERT INTO [FMS_GL_Account] ([GL_AccountNo]) VALUES (@No)", New Hashtable From {{"@No", sAccountNo}}))
             Next
@@ -37,7 +26,7 @@ Public Class FinanceJobTests
         dtbJournals.Columns.Add("JournalNo", GetType(String))
         For Each nAmounts As Decimal() In {New Decimal() {250.4D, -250.4D}, New Decimal() {50D, -40D}}
             Dim typJournal As New cls_FMS_JournalHeader With {
-                .JournalNo = "GJ" & (dtbJournals.Rows.Count + 1), .JournalDescription = "Month end accrual", .GL_PeriodID = 1,
+                .JournalNo = "GJ" & (dtbJournals.Rows.Count + 1), .JournalDescription = "Month end accrual", .GL_PeriodID = 2,
                 .JournalTypeID = DBStructure.clsParamVar.GetID(gtypConnection, "JOURNAL_TYPE", eJournalType.GeneralJournal),
                 .ReviewProcessStatusID = lApprovedID, .Amount = nAmounts(0),
                 .JournalDetail = {New cls_FMS_JournalDetail With {.GL_AccountID = 1, .GL_LocationID = 1, .Amount = nAmounts(0)},
@@ -53,7 +42,7 @@ Public Class FinanceJobTests
 
         With gtypConnection.dbcConnector
             Dim dtbMonthly As DataTable = .GetDataSet("SELECT [GLPeriodID], [GLAccountID], [GLLocationID], [MTDMovementAmount] FROM [FMS_GL_MonthlyMovement] ORDER BY [GLAccountID]").Tables(0)
-            Assert.Equal({"1|1|1|250.4", "1|2|1|-250.4"}, dtbMonthly.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray.Select(Function(o) CDec(o)))))
+            Assert.Equal({"2|1|1|250.4", "2|2|1|-250.4"}, dtbMonthly.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray.Select(Function(o) CDec(o)))))
             Dim dtbYearly As DataTable = .GetDataSet("SELECT [GLYearID], [GLAccountID], [YTDMovementAmount] FROM [FMS_GL_YearlyMovement] ORDER BY [GLAccountID]").Tables(0)
             Assert.Equal({"1|1|250.4", "1|2|-250.4"}, dtbYearly.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray.Select(Function(o) CDec(o)))))
 
@@ -71,6 +60,75 @@ Public Class FinanceJobTests
             dtbHeaders = .GetDataSet("SELECT [BatchNo], [PostedDate] FROM [FMS_JournalHeader] WHERE [ID] = @ID", "Table", New Hashtable From {{"@ID", dtbJournals.Rows(0)("ID")}}).Tables(0)
             Assert.Equal("", dtbHeaders.Rows(0)("BatchNo"))
             Assert.True(IsDBNull(dtbHeaders.Rows(0)("PostedDate")))
+        End With
+    End Sub
+
+    <Fact>
+    Public Sub InvoiceUpdate_PostsInvoicesAndCreditNotesToTheDebtor_AndLeavesOneInAClosedPeriod()
+        StartWithNewDatabase("FinanceInvoiceTest")
+
+        ' Set up first: 30-day trading terms, a debtor on them, the BAS category of total sales, a BAS
+        ' quarter, and November closed for debtors invoicing. Then the invoices entered: INV1 and
+        ' credit note CN1 in December, INV2 in November.
+        Dim lTermsID, lG01ID As Long
+        With gtypConnection.dbcConnector
+            Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRADING_TERMS', '30D', '30 days', 30)"))
+            lTermsID = .Identity
+            Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description]) VALUES ('BAS_CATEGORY', 'G01', 'Total sales')"))
+            lG01ID = .Identity
+            Assert.True(.ExecSQL("INSERT INTO [Debtor] ([DebtorNo], [DebtorName], [TermsID]) VALUES ('C100', 'Coastal Freight', @TermsID)", New Hashtable From {{"@TermsID", lTermsID}}))
+            Assert.True(.ExecSQL("INSERT INTO [FMS_BAS_Calendar] ([PeriodStartDate], [PeriodEndDate]) VALUES (@Start, @End)", New Hashtable From {{"@Start", #10/1/2026#}, {"@End", #12/31/2026#}}))
+            Assert.True(.ExecSQL("UPDATE [FMS_GL_Calendar] SET [DebtorsInvoicingStatusID] = @Closed WHERE [ID] = 1",
+                                 New Hashtable From {{"@Closed", DBStructure.clsParamVar.GetID(gtypConnection, "GL_PERIOD_STATUS", eGL_Period_Status.CLOSED)}}))
+        End With
+        Dim dtbInvoices As New DataTable
+        dtbInvoices.Columns.Add("ID", GetType(Long))
+        For Each oInvoice As Object() In {New Object() {"INV1", eInvoiceRecordType.Invoice, #12/10/2026#, 110D, 10D},
+                                          New Object() {"CN1", eInvoiceRecordType.CreditNotes, #12/12/2026#, 22D, 2D},
+                                          New Object() {"INV2", eInvoiceRecordType.Invoice, #11/20/2026#, 55D, 5D}}
+            Assert.True(DBStructure.clsInvoiceHeader.InsertFMS_InvoiceHeader(New cls_FMS_InvoiceHeader With {
+                .InvoiceNo = oInvoice(0), .Type_InvCred = DBStructure.clsParamVar.GetID(gtypConnection, "INVOICE_RECORD_TYPE", oInvoice(1)), .DateField1 = oInvoice(2),
+                .CustID = 1, .CustCode = "C100", .CustName = "Coastal Freight", .TotalAmount = oInvoice(3), .TotalTax = oInvoice(4), .SubTotal = oInvoice(3) - oInvoice(4)}, gtypConnection))
+            dtbInvoices.Rows.Add(gtypConnection.dbcConnector.Identity)
+        Next
+
+        Assert.True(DBStructure.clsInvoiceUpdate.GenerateInvoiceUpdate(dtbInvoices, New ProgressBar, New Label, gtypConnection, False))
+
+        With gtypConnection.dbcConnector
+            Assert.Equal(88D, CDec(.GetDataSet("SELECT [CurrentBalance] FROM [Debtor] WHERE [ID] = 1").Tables(0).Rows(0)(0)))
+            Dim dtbTransactions As DataTable = .GetDataSet("SELECT [DocumentReferenceID], [TransactionAmount], [ClosingBalanceAmount], [GLPeriodID], [DueDate] FROM [FMS_DebtorTransaction] ORDER BY [ID]").Tables(0)
+            Assert.Equal({"1|110|110|2|2027-01-09", "2|-22|-22|2|2027-01-11"}, dtbTransactions.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", CDec(r(0)), CDec(r(1)), CDec(r(2)), CDec(r(3)), CDate(r(4)).ToString("yyyy-MM-dd"))))
+            Assert.Equal("2|110|-22", String.Join("|", .GetDataSet("SELECT [GLPeriodID], [MTDInvoices], [MTDCredits] FROM [FMS_DebtorMonthlyMovement]").Tables(0).Rows.Cast(Of DataRow).Single().ItemArray.Select(Function(o) CDec(o))))
+            Assert.Equal("1|110|-22|88", String.Join("|", .GetDataSet("SELECT [GLYearID], [YTDInvoices], [YTDCredits], [CurrentBalance] FROM [FMS_DebtorYearlyMovement]").Tables(0).Rows.Cast(Of DataRow).Single().ItemArray.Select(Function(o) CDec(o))))
+            Dim dtbBAS As DataTable = .GetDataSet("SELECT [DocID], [BASCategoryID], [NetAmount], [GSTAmount], [GrossAmount] FROM [FMS_BAS_Detail] ORDER BY [ID]").Tables(0)
+            Assert.Equal({"1|" & lG01ID & "|100|10|110", "2|" & lG01ID & "|-20|-2|-22"}, dtbBAS.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray.Select(Function(o) CDec(o)))))
+            Dim dtbHeaders As DataTable = .GetDataSet("SELECT [InvoiceUpdated], [GLPeriodID] FROM [FMS_InvoiceHeader] ORDER BY [ID]").Tables(0)
+            Assert.Equal({"1|2", "1|2", "0|0"}, dtbHeaders.Rows.Cast(Of DataRow).Select(Function(r) r(0) & "|" & r(1)))
+        End With
+    End Sub
+
+    ''' <summary>
+    ''' Starts the client on a new database of its own, with the GL year July 2026 to June 2027 and
+    ''' its periods November and December 2026 (IDs 1 and 2).
+    ''' </summary>
+    Private Shared Sub StartWithNewDatabase(ByVal sDatabaseName As String)
+        Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
+        For Each sFile As String In {".sqlite", ".sqlite-wal", ".sqlite-shm"}
+            File.Delete(Path.Combine(Environment.CurrentDirectory, sDatabaseName & sFile))
+        Next
+        Dim typServerInfo As New IniFile.cls_ServerInfo
+        typServerInfo.Databases.Add(New IniFile.cls_Database With {.ClientIPAddress = "127.0.0.1", .DatabaseName = sDatabaseName})
+        Assert.True(New IniFile.Processor(New CentralHandlerLibrary.Handler("Test", True, 0, False, "", "")).WriteIniFile(typServerInfo))
+        Assert.True(Mod_Start.Initialise())
+        gchlHandler.SuppressMessages = True
+
+        With gtypConnection.dbcConnector
+            Assert.True(.ExecSQL("INSERT INTO [FMS_GL_Year] ([Code], [StartDate], [EndDate]) VALUES ('FY27', @Start, @End)",
+                                 New Hashtable From {{"@Start", #7/1/2026#}, {"@End", #6/30/2027#}}))
+            For Each dtStart As Date In {#11/1/2026#, #12/1/2026#}
+                Assert.True(.ExecSQL("INSERT INTO [FMS_GL_Calendar] ([YearID], [GLPeriod], [PeriodName], [PeriodStartDate], [PeriodEndDate]) VALUES (1, @Period, @Name, @Start, @End)",
+                                     New Hashtable From {{"@Period", CStr(dtStart.Month - 6)}, {"@Name", MonthName(dtStart.Month)}, {"@Start", dtStart}, {"@End", dtStart.AddMonths(1).AddDays(-1)}}))
+            Next
         End With
     End Sub
 
