@@ -11,8 +11,8 @@ public enum eInvoiceStatus
     // Names the callers use for the members above.
     Invoice_Status_Cancel = Cancelled, Invoice_Status_Distributed = Distributed,
     Invoice_Status_Entered = Entered, Invoice_Status_Update = Updated,
-    Invoice_Status_Reserved = Reserved, eDeleted = Cancelled,
+    Invoice_Status_Reserved = Reserved, eDeleted = Cancelled, Open = Entered,
     // Members the callers use that the list above did not hold.
-    Open = 5, Reversed = 6, PostedInvoice = 7, Working = 8, Unposted = 9, Draft = 10, eDB = 11,
+    Reversed = 6, PostedInvoice = 7, Working = 8, Unposted = 9, Draft = 10, eDB = 11,
     eProFormaInvoice = 12
 }
