@@ -3057,3 +3057,21 @@ GO
 -- Messaging and integration: e-mail, notifications, imports
 -- @@ job28 tables
 
+-- Document templates: letters e-mailed to a debtor (clsDocumentTemplate, clsEmail_DocumentTemplate)
+CREATE TABLE [DocumentTemplate] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [GroupID] bigint NOT NULL DEFAULT 0,
+    [CRMCategoryID] bigint NOT NULL DEFAULT 0,
+    [CRMNoteID] bigint NOT NULL DEFAULT 0,
+    [ReceiverEmailTypeID] bigint NOT NULL DEFAULT 0,
+    [SendAsOneEmail] int NOT NULL DEFAULT 0,
+    [Template_Code] nvarchar(50) NULL,
+    [Template_Name] nvarchar(255) NULL,
+    [Template_Detail] nvarchar(max) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [Subject] nvarchar(255) NULL,
+    [Sender] nvarchar(255) NULL,
+    [TemplateContent_HTML] varbinary(max) NULL
+)
+GO
+

@@ -11,11 +11,12 @@ Public Class clsEmailLogLineStatusVar
     ''' <param name="eField">The enum value for the data (description, value,...) requested following LANTAVIA.Enums.ReturnTypes</param>
     ''' <returns>Returns the requested data for the status</returns>
     Public Shared Function GetValue(ByVal eStatus As LANTAVIA.Enums.EnumEmailLogDetailStatus, ByVal typConnection As IConnectionVars,
-                                    Optional ByVal eField As ReturnTypes = ReturnTypes.NumField1) As String
+                                    Optional ByVal eField As ReturnTypes = ReturnTypes.ID) As String
         ' The parameter row is matched on the numeric value of EnumEmailLogDetailStatus, which
         ' must equal the stored NumField1.
         Dim strWhere As String = "NumField1 = " & Val(eStatus)
-        ' "EMAILLOGDETAIL_STATUS" is the parameter group searched. eField defaults to Value.
+        ' "EMAILLOGDETAIL_STATUS" is the parameter group searched. eField defaults to the ID,
+        ' which the lines store as their StatusID and GroupStatusID.
         Return clsParamVar.GetValue(typConnection, "EMAILLOGDETAIL_STATUS", strWhere, eField)
     End Function 'GetValue
 

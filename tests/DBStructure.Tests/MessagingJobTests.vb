@@ -1,0 +1,101 @@
+Imports Client
+Imports LANTAVIA.Enums
+
+''' <summary>
+''' Messaging (job 28) through the client's connection: a document template queued in the e-mail
+''' log for a debtor, then made into the debtor's e-mail as the server's mail pass does.
+''' </summary>
+Public Class MessagingJobTests
+
+    Private Shared _iTest As Integer
+    Private ReadOnly _lDebtorID As Long
+
+    ''' <summary>
+    ''' A database of its own per test (004 caches parameters by database name), the seed user logged
+    ''' in, the e-mail log's set-up (parameter lists) and a debtor with two addresses.
+    ''' </summary>
+    Public Sub New()
+        Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
+        _iTest += 1
+        Dim sDatabase As String = "MessagingJobTest" & _iTest
+        For Each sFile As String In {".sqlite", ".sqlite-wal", ".sqlite-shm"}
+            File.Delete(Path.Combine(Environment.CurrentDirectory, sDatabase & sFile))
+        Next
+        Dim typServerInfo As New IniFile.cls_ServerInfo
+        typServerInfo.Databases.Add(New IniFile.cls_Database With {.ClientIPAddress = "127.0.0.1", .DatabaseName = sDatabase})
+        Assert.True(New IniFile.Processor(New CentralHandlerLibrary.Handler("Test", True, 0, False, "", "")).WriteIniFile(typServerInfo))
+        Assert.True(Mod_Start.Initialise())
+        gchlHandler.SuppressMessages = True
+        Assert.True(gsecSecurity.Login("admin", "admin", False))
+
+        With gtypConnection.dbcConnector
+            Dim sParam As String = "INSERT INTO [Param] ([Param], [Code], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES (@Param, @Code, @NumField1, @NumField2, @TextField1, @TextField2, @TextField3)"
+            For Each oRow As Object() In {New Object() {"AUTO_NUMBER", "EMAIL_LOG_HEADER", 6, 1, "EmailLogHeader", "RunningNo", "EL"},
+                                          New Object() {"EMAILLOG_RUN_TYPE", "DOCUMENT_TEMPLATE", CInt(EnumEmailLogRunType.DocumentTemplate), 0, "", "", ""},
+                                          New Object() {"EMAILLOGDETAIL_RUN_TYPE", "DOCUMENT_TEMPLATE", CInt(EnumEmailLogDetailRunType.DocumentTemplate), 0, "", "", ""},
+                                          New Object() {"EMAILLOG_STATUS", "OUTSTANDING", CInt(EnumEmailLogStatus.Outstanding), 0, "", "", ""},
+                                          New Object() {"EMAILLOGDETAIL_STATUS", "OUTSTANDING", CInt(EnumEmailLogDetailStatus.Outstanding), 0, "", "", ""},
+                                          New Object() {"EMAILLOGDETAIL_STATUS", "READY", CInt(EnumEmailLogDetailStatus.readytosend), 0, "", "", ""},
+                                          New Object() {"EMAILLOGDETAIL_STATUS", "REJECTED", CInt(EnumEmailLogDetailStatus.Rejected), 0, "", "", ""}}
+                Assert.True(.ExecSQL(sParam, New Hashtable From {{"@Param", oRow(0)}, {"@Code", oRow(1)}, {"@NumField1", oRow(2)}, {"@NumField2", oRow(3)}, {"@TextField1", oRow(4)}, {"@TextField2", oRow(5)}, {"@TextField3", oRow(6)}}))
+            Next
+            Assert.True(.ExecSQL("INSERT INTO [Debtor] ([DebtorNo], [DebtorName]) VALUES (@No, @Name)", New Hashtable From {{"@No", "D100"}, {"@Name", "Harbour Traders"}}))
+            _lDebtorID = .Identity
+            For Each sAddress As String In {"accounts@harbour.example", "owner@harbour.example"}
+                Assert.True(.ExecSQL("INSERT INTO [Email] ([EmailTypeID], [ReferenceID], [ReferenceType], [EmailAddress]) VALUES (0, @Debtor, @Type, @Address)",
+                                     New Hashtable From {{"@Debtor", _lDebtorID}, {"@Type", CInt(ReferenceType.Debtor)}, {"@Address", sAddress}}))
+            Next
+        End With
+    End Sub
+
+    Private Shared Function Scalar(ByVal sSQL As String, Optional ByVal htParameters As Hashtable = Nothing) As Object
+        Dim dtsData As DataSet = gtypConnection.dbcConnector.GetDataSet(sSQL, "Table", If(htParameters, New Hashtable))
+        Return dtsData.Tables(0).Rows(0)(0)
+    End Function
+
+    ''' <summary>The letter as the template screen saves it.</summary>
+    Private Shared Function AddTemplate(ByVal bActive As Boolean) As Long
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [DocumentTemplate] ([Template_Code], [Active], [Subject], [Sender], [TemplateContent_HTML]) VALUES ('LETTER', @Active, @Subject, @Sender, @Body)",
+                                                        New Hashtable From {{"@Active", If(bActive, 1, 0)}, {"@Subject", "Account <<DEBTORNO>> of <<DEBTORNAME>>"}, {"@Sender", "office@example.com"}, {"@Body", Text.Encoding.UTF8.GetBytes("<p>Dear customer</p>")}}))
+        Return gtypConnection.dbcConnector.Identity
+    End Function
+
+    <Fact>
+    Public Sub DocumentTemplate_QueuedForADebtor_BecomesTheDebtorsEmailReadyToSend()
+        Dim lTemplateID As Long = AddTemplate(True)
+
+        Using typDocumentLog As New DBStructure.clsEmailLog.DocumentTemplate(gtypConnection)
+            Assert.True(typDocumentLog.EmailDocumentTemplate(lTemplateID, _lDebtorID))
+        End Using
+        Assert.Equal("EL000001", Scalar("SELECT [RunningNo] FROM [EmailLogHeader]"))
+        Assert.Equal(1L, CLng(Scalar("SELECT COUNT(*) FROM [EmailLogLines] WHERE [RefID] = @Debtor AND [NumField1] = @Template", New Hashtable From {{"@Debtor", _lDebtorID}, {"@Template", lTemplateID}})))
+
+        Using typEmailLog As New DBStructure.clsEmailLog(gtypConnection)
+            Assert.True(typEmailLog.CreateOutstandingEmail())
+        End Using
+        Dim drwLine As DataRow = gtypConnection.dbcConnector.GetDataSet("SELECT * FROM [EmailLogLines]").Tables(0).Rows(0)
+        Assert.Equal("Account D100 of Harbour Traders", drwLine("Subject"))
+        Assert.Equal("<p>Dear customer</p>", drwLine("Emailbody"))
+        Assert.Equal(CLng(Scalar("SELECT [ID] FROM [Param] WHERE [Code] = 'READY'")), CLng(drwLine("StatusID")))
+        Assert.Equal({"accounts@harbour.example", "owner@harbour.example"},
+                     gtypConnection.dbcConnector.GetDataSet("SELECT [EmailAddress] FROM [EmailLogLineAddress] ORDER BY [ID]").Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString))
+    End Sub
+
+    <Fact>
+    Public Sub EmailLog_WritesNothingForARunTypeWithoutSetUp_AndRejectsALineItCannotMakeOnce()
+        Assert.False(DBStructure.clsEmailLog.CreateEmailLog(EnumEmailLogRunType.Invoice, _lDebtorID, gtypConnection, EnumEmailLogDetailRunType.Invoice))
+        Assert.Equal(0L, CLng(Scalar("SELECT COUNT(*) FROM [EmailLogHeader]")))
+
+        ' An inactive letter cannot be made: its line is rejected, without receivers, and not tried again.
+        Using typDocumentLog As New DBStructure.clsEmailLog.DocumentTemplate(gtypConnection)
+            Assert.True(typDocumentLog.EmailDocumentTemplate(AddTemplate(False), _lDebtorID))
+        End Using
+        Using typEmailLog As New DBStructure.clsEmailLog(gtypConnection)
+            Assert.True(typEmailLog.CreateOutstandingEmail())
+            Assert.Equal(CLng(Scalar("SELECT [ID] FROM [Param] WHERE [Code] = 'REJECTED'")), CLng(Scalar("SELECT [StatusID] FROM [EmailLogLines]")))
+            Assert.Equal(0L, CLng(Scalar("SELECT COUNT(*) FROM [EmailLogLineAddress]")))
+            Assert.False(typEmailLog.CreateOutstandingEmail())
+        End Using
+    End Sub
+
+End Class
