@@ -3075,3 +3075,87 @@ CREATE TABLE [DocumentTemplate] (
 )
 GO
 
+-- Events and the notifications made from them (clsEvent, clsEventSetup, clsCreateNotification, clsProcessNotification)
+CREATE TABLE [Event] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [EventDate] datetime NULL,
+    [EventTypeID] bigint NOT NULL DEFAULT 0,
+    [ReferenceTypeID] bigint NOT NULL DEFAULT 0,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [ReferenceID2] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [CNItemLineID] bigint NOT NULL DEFAULT 0,
+    [StockOrderID] bigint NOT NULL DEFAULT 0,
+    [CustomerOrderID] bigint NOT NULL DEFAULT 0,
+    [ReportingDelaySeconds] bigint NOT NULL DEFAULT 0,
+    [NotificationEnabled] bit NOT NULL DEFAULT 0,
+    [EventProcessed] bit NOT NULL DEFAULT 0,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [EventGroupGuid] uniqueidentifier NULL
+)
+GO
+
+CREATE TABLE [EventSetup] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [SenderReceiverID] bigint NOT NULL DEFAULT 0,
+    [EventTypeID] bigint NOT NULL DEFAULT 0,
+    [DataTypeID] bigint NOT NULL DEFAULT 0,
+    [DeliveryTypeID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [Url] nvarchar(255) NOT NULL DEFAULT '',
+    [FileName] nvarchar(255) NOT NULL DEFAULT '',
+    [FileExtension] nvarchar(50) NOT NULL DEFAULT '',
+    [FileLocation] nvarchar(255) NOT NULL DEFAULT '',
+    [FileIncludesHeaders] int NOT NULL DEFAULT 0,
+    [FieldSeparator] nvarchar(10) NOT NULL DEFAULT '',
+    [Active] int NOT NULL DEFAULT 1,
+    [TemplateID] bigint NOT NULL DEFAULT 0,
+    [EmailTemplateID] bigint NOT NULL DEFAULT 0,
+    [SMSTemplateID] bigint NOT NULL DEFAULT 0,
+    [APIKey] nvarchar(255) NULL,
+    [APIToken] nvarchar(max) NULL,
+    [APIAuthorisationTypeID] bigint NOT NULL DEFAULT 0,
+    [UserName] nvarchar(100) NULL,
+    [Password] nvarchar(100) NULL,
+    [ImageFormatID] bigint NOT NULL DEFAULT 0,
+    [ImageSourceField] nvarchar(100) NULL,
+    [FTPSecureFlag] int NOT NULL DEFAULT 0,
+    [UseSFTPFlag] int NOT NULL DEFAULT 0,
+    [SFTPPrivateKey] nvarchar(max) NULL,
+    [SFTPPrivateKeyPassphrase] nvarchar(255) NULL,
+    [SFTPServerFingerprint] nvarchar(255) NULL,
+    [SFTPAuthorisationTypeID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [Notification] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [EventTypeID] bigint NOT NULL DEFAULT 0,
+    [EventID] bigint NOT NULL DEFAULT 0,
+    [NotificationDate] datetime NULL,
+    [NotificationDataTypeID] bigint NOT NULL DEFAULT 0,
+    [NotificationDeliveryTypeID] bigint NOT NULL DEFAULT 0,
+    [NotificationProcessed] bit NOT NULL DEFAULT 0,
+    [NotificationProcessedDate] datetime NULL,
+    [EventGroupGuid] uniqueidentifier NULL,
+    [NumberAttempts] int NOT NULL DEFAULT 0,
+    [SuspendedFlag] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [NotificationRecipient] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [NotificationID] bigint NOT NULL DEFAULT 0,
+    [SenderReceiverID] bigint NOT NULL DEFAULT 0,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [Url] nvarchar(255) NULL,
+    [FileLocation] nvarchar(255) NULL,
+    [Email] nvarchar(255) NULL,
+    [Phone] nvarchar(50) NULL,
+    [Sent] int NOT NULL DEFAULT 0
+)
+GO
+

@@ -98,4 +98,48 @@ Public Class MessagingJobTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ConsignmentEvent_BecomesOneEmailNotificationForTheDebtorsSetUp()
+        With gtypConnection.dbcConnector
+            ' The set-up screens' rows: events and notifications switched on, the event type naming its
+            ' data query, the e-mail delivery and the debtor's event set-up with its e-mail template.
+            Dim lYesID As Long = CLng(Scalar("SELECT [ID] FROM [Param] WHERE [Param] = 'YESNO' AND [Code] = 'Yes'"))
+            For Each sPreference As String In {"ENABLE_EVENTS", "CREATE_NOTIFICATIONS"}
+                Assert.True(.ExecSQL("INSERT INTO [ClientPreferences] ([FieldName], [DefaultID]) VALUES (@Name, @Yes)", New Hashtable From {{"@Name", sPreference}, {"@Yes", lYesID}}))
+            Next
+            Dim sParam As String = "INSERT INTO [Param] ([Param], [Code], [NumField1], [NumField3], [TextField1]) VALUES (@Param, @Code, @NumField1, 0, @TextField1)"
+            Assert.True(.ExecSQL(sParam, New Hashtable From {{"@Param", "EVENTTYPE"}, {"@Code", "CONSIGNMENT_CREATED"}, {"@NumField1", CInt(eEventType.ConsignmentCreated)}, {"@TextField1", "EVENT_CONSIGNMENT"}}))
+            Dim lEventTypeID As Long = .Identity
+            Assert.True(.ExecSQL(sParam, New Hashtable From {{"@Param", "NOTIFICATION_DELIVERYTYPE"}, {"@Code", "EMAIL"}, {"@NumField1", CInt(eNotificationDeliveryType.Email)}, {"@TextField1", ""}}))
+            Dim lDeliveryTypeID As Long = .Identity
+            Assert.True(.ExecSQL(sParam, New Hashtable From {{"@Param", "NOTIFICATION_DATATYPE"}, {"@Code", "PDF"}, {"@NumField1", CInt(eNotificationDataType.PDF)}, {"@TextField1", ""}}))
+            Dim lDataTypeID As Long = .Identity
+            Assert.True(.ExecSQL("INSERT INTO [SQL_Statements] ([Name], [SQL_Statement]) VALUES ('EVENT_CONSIGNMENT', @SQL)",
+                                 New Hashtable From {{"@SQL", "SELECT [ID] AS [DebtorID], %ConsignmentID% AS [ConsignmentID] FROM [Debtor] WHERE [DebtorNo] = 'D100'"}}))
+            ' The template's receiver type is one the debtor has no address of: its default address is taken.
+            Assert.True(.ExecSQL("INSERT INTO [EmailDocumentTemplate] ([TemplateName], [Subject], [Active], [ReceiverEmailTypeID]) VALUES ('Consignment created', 'Your consignment', 1, 7)"))
+            Dim lEmailTemplateID As Long = .Identity
+            For Each lSetupDebtorID As Long In {_lDebtorID, _lDebtorID + 1}
+                Assert.True(.ExecSQL("INSERT INTO [EventSetup] ([DebtorID], [EventTypeID], [DataTypeID], [DeliveryTypeID], [EmailTemplateID]) VALUES (@Debtor, @EventType, @DataType, @DeliveryType, @Template)",
+                                     New Hashtable From {{"@Debtor", lSetupDebtorID}, {"@EventType", lEventTypeID}, {"@DataType", lDataTypeID}, {"@DeliveryType", lDeliveryTypeID}, {"@Template", lEmailTemplateID}}))
+            Next
+            Assert.True(.ExecSQL("UPDATE [Email] SET [IsDefault] = 1 WHERE [EmailAddress] = 'accounts@harbour.example'"))
+
+            Assert.True(DBStructure.clsEvent.CreateConsignmentEvent(eEventType.ConsignmentCreated, 42, 0, 0, Guid.NewGuid, gtypConnection))
+            Dim lEventID As Long = CLng(Scalar("SELECT [ID] FROM [Event] WHERE [ConsignmentID] = 42"))
+
+            Dim typResult As DBStructure.clsCreateNotificationResult = DBStructure.clsCreateNotification.CreateNotifications(gtypConnection)
+            Assert.Equal(1, typResult.NotificationsCreated)
+            Assert.Equal(0, typResult.Exceptions)
+            Dim drwNotification As DataRow = .GetDataSet("SELECT * FROM [Notification]").Tables(0).Rows.Cast(Of DataRow).Single
+            Assert.Equal(lEventID, CLng(drwNotification("EventID")))
+            Assert.Equal(lDeliveryTypeID, CLng(drwNotification("NotificationDeliveryTypeID")))
+            Assert.Equal({"accounts@harbour.example"}, .GetDataSet("SELECT [Email] FROM [NotificationRecipient] WHERE [NotificationID] = @ID AND [DebtorID] = @Debtor", "Table",
+                                                                   New Hashtable From {{"@ID", drwNotification("ID")}, {"@Debtor", _lDebtorID}}).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString))
+            ' The event is processed: a second run makes nothing more.
+            Assert.Equal(0, DBStructure.clsCreateNotification.CreateNotifications(gtypConnection).NotificationsCreated)
+            Assert.Equal(1L, CLng(Scalar("SELECT COUNT(*) FROM [Notification]")))
+        End With
+    End Sub
+
 End Class
