@@ -3,7 +3,8 @@ Imports LANTAVIA.Enums
 
 ''' <summary>
 ''' Messaging (job 28) through the client's connection: a document template queued in the e-mail
-''' log for a debtor, then made into the debtor's e-mail as the server's mail pass does.
+''' log for a debtor, then made into the debtor's e-mail as the server's mail pass does; a
+''' consignment event made into a notification for the debtor's event set-up.
 ''' </summary>
 Public Class MessagingJobTests
 
