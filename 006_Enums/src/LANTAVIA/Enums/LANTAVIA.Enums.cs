@@ -391,11 +391,13 @@ namespace LANTAVIA.Enums
         Web_Pending = 8,
         Cancel = 9,
         CreateEmailFailed = 10,
-        // Names the callers use for the members above.
-        PendingSend = Pending,
+        // Names the callers use for the members above: every sender marks its new lines to be
+        // sent under one of these, and the mail server sends them.
+        PendingSend = Pending, Ready = Pending, New_ = Pending, readytosend = Pending,
+        Readytobesent = Pending, NEW_val = Pending, Waiting = Pending, eATD = Pending,
+        ImportedSuccessfully = Pending, Awaiting = Pending,
         // Members the callers use that the list above did not hold.
-        Ready = 11, New_ = 12, readytosend = 13, Readytobesent = 14, NEW_val = 15, Waiting = 16,
-        Outstanding = 17, eATD = 18, ImportedSuccessfully = 19, Awaiting = 20, Completed = 21,
+        Outstanding = 17, Completed = 21,
         Aborted = 22, Rejected = 23,
         BAD_ADDRESS = 24, Unread = 25
     }
