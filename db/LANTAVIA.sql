@@ -3044,6 +3044,411 @@ GO
 
 -- Warehouse: stock, bins, orders
 -- @@ job25 tables
+CREATE TABLE [WMS_BinLocation] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [Code] nvarchar(50) NOT NULL,
+    [Description] nvarchar(255) NULL,
+    [BinClassID] bigint NOT NULL DEFAULT 0,
+    [BinTypeID] bigint NOT NULL DEFAULT 0,
+    [Aisle] int NOT NULL DEFAULT 0,
+    [Bay] int NOT NULL DEFAULT 0,
+    [Height] decimal(18,6) NOT NULL DEFAULT 0,
+    [Length] decimal(18,6) NOT NULL DEFAULT 0,
+    [Width] decimal(18,6) NOT NULL DEFAULT 0,
+    [HeightDim] int NOT NULL DEFAULT 0,
+    [Weight] decimal(18,6) NOT NULL DEFAULT 0,
+    [VolumeUse] int NOT NULL DEFAULT 0,
+    [WeightUse] int NOT NULL DEFAULT 0,
+    [QuantityUse] int NOT NULL DEFAULT 0,
+    [WHAreaID] bigint NOT NULL DEFAULT 0,
+    [AccessRatingID] bigint NOT NULL DEFAULT 0,
+    [TemperatureZoneID] bigint NOT NULL DEFAULT 0,
+    [PrincipalID] bigint NOT NULL DEFAULT 0,
+    [DGClassID] bigint NOT NULL DEFAULT 0,
+    [RMS_CarriageID] bigint NOT NULL DEFAULT 0,
+    [PickSequenceNo] int NOT NULL DEFAULT 0,
+    [StorageType] int NOT NULL DEFAULT 0,
+    [PickfaceFlag] int NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [WMS_BinLocation_ML] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [WMS_BinLocationID] bigint NOT NULL,
+    [LanguageID] bigint NOT NULL,
+    [Code] nvarchar(50) NULL,
+    [Description] nvarchar(255) NULL
+)
+GO
+
+-- A product's stock per warehouse and principal, per batch, and per bin: moved by stock transactions.
+CREATE TABLE [WMS_ProdWH] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PrincipalID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [SOHQty] decimal(18,6) NOT NULL DEFAULT 0,
+    [CommittedQty] decimal(18,6) NOT NULL DEFAULT 0,
+    [MFGCommittedQty] decimal(18,6) NOT NULL DEFAULT 0,
+    [FcstCommittedQty] decimal(18,6) NOT NULL DEFAULT 0,
+    [FCSTMFGCommittedQty] decimal(18,6) NOT NULL DEFAULT 0,
+    [OnOrderQty] decimal(18,6) NOT NULL DEFAULT 0,
+    [MFGOnOrderQty] decimal(18,6) NOT NULL DEFAULT 0,
+    [FcstOnOrderQty] decimal(18,6) NOT NULL DEFAULT 0,
+    [FCSTMFGOnOrderQty] decimal(18,6) NOT NULL DEFAULT 0,
+    [InTransitQty] decimal(18,6) NOT NULL DEFAULT 0,
+    [StocktakeQty] decimal(18,6) NOT NULL DEFAULT 0,
+    [WIPQty] decimal(18,6) NOT NULL DEFAULT 0,
+    [ReservedQty] decimal(18,6) NOT NULL DEFAULT 0,
+    [GradedSOHQty] decimal(18,6) NOT NULL DEFAULT 0,
+    [GradedReservedQty] decimal(18,6) NOT NULL DEFAULT 0,
+    [MinStockLevel] decimal(18,6) NOT NULL DEFAULT 0,
+    [MinStockLevelDays] decimal(18,6) NOT NULL DEFAULT 0,
+    [MaxStockLevel] decimal(18,6) NOT NULL DEFAULT 0,
+    [EstimatedLowStockQty] decimal(18,6) NOT NULL DEFAULT 0,
+    [MinOrderQty] decimal(18,6) NOT NULL DEFAULT 0,
+    [OrderMultiple] decimal(18,6) NOT NULL DEFAULT 0,
+    [LeadTime] decimal(18,6) NOT NULL DEFAULT 0,
+    [BinLocationID] bigint NOT NULL DEFAULT 0,
+    [ReceiptBinLocationID] bigint NOT NULL DEFAULT 0,
+    [BinMinCapacity] decimal(18,6) NOT NULL DEFAULT 0,
+    [UseDefaultBinOnly] int NOT NULL DEFAULT 0,
+    [BinStorageType] int NOT NULL DEFAULT 0,
+    [FcstAvgDailyUseMFG] decimal(18,6) NOT NULL DEFAULT 0,
+    [FcstAvgDailyUseSales] decimal(18,6) NOT NULL DEFAULT 0,
+    [CycleCountCategoryID] bigint NOT NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [DateLastMovement] datetime NULL,
+    [DateLastStocktake] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [WMS_ProdWHBatch] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PrincipalID] bigint NOT NULL DEFAULT 0,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [Serial_Batch] nvarchar(100) NOT NULL DEFAULT '',
+    [GradeID] bigint NOT NULL DEFAULT 0,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [SOHQty] decimal(18,6) NOT NULL DEFAULT 0,
+    [CommittedQty] decimal(18,6) NOT NULL DEFAULT 0,
+    [OnOrderQty] decimal(18,6) NOT NULL DEFAULT 0,
+    [InTransitQty] decimal(18,6) NOT NULL DEFAULT 0,
+    [WIPQty] decimal(18,6) NOT NULL DEFAULT 0,
+    [StockNotesID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [WMS_ProdWHBatchBin] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PrincipalID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [BinLocationID] bigint NOT NULL DEFAULT 0,
+    [GradeID] bigint NOT NULL DEFAULT 0,
+    [Serial_Batch] nvarchar(100) NOT NULL DEFAULT '',
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [SOHQty] decimal(18,6) NOT NULL DEFAULT 0,
+    [ReservedQty] decimal(18,6) NOT NULL DEFAULT 0,
+    [StockNotesID] bigint NOT NULL DEFAULT 0,
+    [InStockTake] int NOT NULL DEFAULT 0,
+    [LastMovement] datetime NULL,
+    [LastStocktake] datetime NULL,
+    [LastReceiptDate] datetime NULL,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [WMS_StockNotes] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Notes] nvarchar(max) NULL
+)
+GO
+
+-- Every movement of stock (StockTransType in TransactionType), signed: Qty in stock units,
+-- TransactionQty in the document's unit (UOMID); ReferenceID the document, ReferenceDetailLineID its line.
+CREATE TABLE [WMS_StockTransaction] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PrincipalID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [BinLocationID] bigint NOT NULL DEFAULT 0,
+    [Serial_Batch] nvarchar(100) NOT NULL DEFAULT '',
+    [GradeID] bigint NOT NULL DEFAULT 0,
+    [Qty] decimal(18,6) NOT NULL DEFAULT 0,
+    [TransactionQty] decimal(18,6) NOT NULL DEFAULT 0,
+    [DocDateOpenBalQty] decimal(18,6) NOT NULL DEFAULT 0,
+    [TxnDateOpenBalQty] decimal(18,6) NOT NULL DEFAULT 0,
+    [TransactionDate] datetime NULL,
+    [TransactionType] int NOT NULL DEFAULT 0,
+    [DocumentDate] datetime NULL,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [ReferenceDetailLineID] bigint NOT NULL DEFAULT 0,
+    [Reference] nvarchar(255) NULL,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [ReasonID] bigint NOT NULL DEFAULT 0,
+    [ManualReason] nvarchar(255) NULL,
+    [UOMID] bigint NOT NULL DEFAULT 0,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [PackageID] bigint NOT NULL DEFAULT 0,
+    [NonTraceSerialBatch] nvarchar(100) NULL,
+    [StockNotesID] bigint NOT NULL DEFAULT 0,
+    [isImported] int NOT NULL DEFAULT 0,
+    [isExported] int NOT NULL DEFAULT 0,
+    [DateExported] datetime NULL
+)
+GO
+
+CREATE TABLE [WMS_StockAdjustment] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AdjustmentNo] nvarchar(20) NOT NULL DEFAULT '',
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [PrincipalID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [AdjustmentDate] datetime NULL,
+    [ActualAdjustmentDate] datetime NULL,
+    [DateCreated] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_StockAdjustmentLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockAdjustmentID] bigint NOT NULL DEFAULT 0,
+    [StockTransactionID] bigint NOT NULL DEFAULT 0,
+    [ProductCost] decimal(18,6) NOT NULL DEFAULT 0
+)
+GO
+
+-- A customer's order of stock from a warehouse: its lines, the batch lines each line is picked
+-- from (ProdWHBatchBinID: the stock row), its extra charges; despatch takes the stock out.
+CREATE TABLE [CustomerOrder] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [OrderNo] nvarchar(50) NOT NULL DEFAULT '',
+    [BackOrderNo] nvarchar(50) NOT NULL DEFAULT '',
+    [OrderDate] datetime NULL,
+    [PrincipalID] bigint NOT NULL DEFAULT 0,
+    [CustomerID] bigint NOT NULL DEFAULT 0,
+    [CustomerReference] nvarchar(255) NULL,
+    [Reference] nvarchar(255) NULL,
+    [CustomerPickupFlag] int NOT NULL DEFAULT 0,
+    [DestinationID] bigint NOT NULL DEFAULT 0,
+    [DestinationManAddress] int NOT NULL DEFAULT 0,
+    [DestinationName] nvarchar(255) NULL,
+    [DestinationAddressID] bigint NOT NULL DEFAULT 0,
+    [DestinationContactName] nvarchar(255) NULL,
+    [DestinationTelephoneNo] nvarchar(50) NULL,
+    [DestinationAreaID] bigint NOT NULL DEFAULT 0,
+    [DeliveryFlag] int NOT NULL DEFAULT 0,
+    [DeliveryDate] datetime NULL,
+    [OriginalDeliveryDate] datetime NULL,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [DispatchBinID] bigint NOT NULL DEFAULT 0,
+    [OperationalStatusID] bigint NOT NULL DEFAULT 0,
+    [FinancialStatusID] bigint NOT NULL DEFAULT 0,
+    [Instructions] nvarchar(max) NULL,
+    [Notes] nvarchar(max) NULL,
+    [OrderPrinted] int NOT NULL DEFAULT 0,
+    [DespatchDockedPrinted] int NOT NULL DEFAULT 0,
+    [PickSlipPrintCount] int NOT NULL DEFAULT 0,
+    [DespatchPrintCount] int NOT NULL DEFAULT 0,
+    [AllowPartialBackorders] int NOT NULL DEFAULT 0,
+    [Operator] nvarchar(100) NULL,
+    [SubTotal] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalExtraCharges] decimal(18,6) NOT NULL DEFAULT 0,
+    [Tax] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [UserDefined1] nvarchar(255) NULL, [UserDefined2] nvarchar(255) NULL, [UserDefined3] nvarchar(255) NULL,
+    [UserDefined4] nvarchar(255) NULL, [UserDefined5] nvarchar(255) NULL,
+    [ChargeZoneID] bigint NOT NULL DEFAULT 0,
+    [DeliveryRunID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentReference] nvarchar(255) NULL,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentDebtorID] bigint NOT NULL DEFAULT 0,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [DateEntered] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [SalesmanID] bigint NOT NULL DEFAULT 0,
+    [SalesAreaID] bigint NOT NULL DEFAULT 0,
+    [AssignedToID] bigint NOT NULL DEFAULT 0,
+    [PickedByUserID] bigint NOT NULL DEFAULT 0,
+    [DespatchDate] datetime NULL,
+    [OrderImported] int NOT NULL DEFAULT 0,
+    [IsImported] int NOT NULL DEFAULT 0,
+    [ImportFileName] nvarchar(255) NULL,
+    [DeliveryRequired] int NOT NULL DEFAULT 0,
+    [BulkPickSlipID] bigint NOT NULL DEFAULT 0,
+    [ExternalOrderType] nvarchar(100) NULL,
+    [ExternalInvoiceStatus] nvarchar(100) NULL,
+    [JobReference] nvarchar(255) NULL,
+    [ChargeTypeID] bigint NOT NULL DEFAULT 0,
+    [CustomerDocRef] nvarchar(255) NULL,
+    [ConfirmationFileTypeID] bigint NOT NULL DEFAULT 0,
+    [AllItemsScanned] int NOT NULL DEFAULT 0,
+    [GradedStockOnly] int NOT NULL DEFAULT 0,
+    [GradeID] bigint NOT NULL DEFAULT 0,
+    [EDIPODResponseRequired] int NOT NULL DEFAULT 0,
+    [EDIPODResponseSent] int NOT NULL DEFAULT 0,
+    [EDIResponsePrincipalWH] nvarchar(100) NULL,
+    [SpecialRequirements] int NOT NULL DEFAULT 0,
+    [ReleaseForPicking] int NOT NULL DEFAULT 0,
+    [PickDateWanted] datetime NULL,
+    [WasPicked] int NOT NULL DEFAULT 0,
+    [SubcontractorID] bigint NOT NULL DEFAULT 0,
+    [SubcontractorChargeAccountID] bigint NOT NULL DEFAULT 0,
+    [SubcontractorCalcAccountID] bigint NOT NULL DEFAULT 0,
+    [OrderExportedFlag] int NOT NULL DEFAULT 0,
+    [NeedsReAllocationFlag] int NOT NULL DEFAULT 0,
+    [DriverID] bigint NOT NULL DEFAULT 0,
+    [CarrierID] bigint NOT NULL DEFAULT 0,
+    [CarrierServiceID] bigint NOT NULL DEFAULT 0,
+    [TrackingNumber] nvarchar(100) NULL,
+    [ReceiverEmailAddress] nvarchar(255) NULL,
+    [IsTransfer] int NOT NULL DEFAULT 0,
+    [TransferStockOrderID] bigint NOT NULL DEFAULT 0,
+    [TimedJobPickupTime] datetime NULL,
+    [TimedJobDeliveryTime] datetime NULL,
+    [WebUserID] bigint NOT NULL DEFAULT 0,
+    [StockOrderID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [CustomerOrderLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CustomerOrderID] bigint NOT NULL DEFAULT 0,
+    [LineNumber] nvarchar(50) NULL,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [ProductUOMID] bigint NOT NULL DEFAULT 0,
+    [QtyOrdered] decimal(18,6) NOT NULL DEFAULT 0,
+    [QtyShipped] decimal(18,6) NOT NULL DEFAULT 0,
+    [BackOrderQty] decimal(18,6) NOT NULL DEFAULT 0,
+    [CustomerOrderedQty] decimal(18,6) NOT NULL DEFAULT 0,
+    [SOHQuantity] decimal(18,6) NOT NULL DEFAULT 0,
+    [SOHQtyAllocated] decimal(18,6) NOT NULL DEFAULT 0,
+    [ShortStockFlag] int NOT NULL DEFAULT 0,
+    [ChargingMethodID] bigint NOT NULL DEFAULT 0,
+    [ChargingUOMID] bigint NOT NULL DEFAULT 0,
+    [ChargeQuantity] decimal(18,6) NOT NULL DEFAULT 0,
+    [LineTotal] decimal(18,6) NOT NULL DEFAULT 0,
+    [CustomerPONumber] nvarchar(100) NULL,
+    [CustomerProductNumber] nvarchar(100) NULL,
+    [Comment] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [CustomerOrderBatchDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CustomerOrderID] bigint NOT NULL DEFAULT 0,
+    [CustomerOrderLineID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [ProdWHBatchBinID] bigint NOT NULL DEFAULT 0,
+    [SerialBatchID] bigint NOT NULL DEFAULT 0,
+    [SerialBatch] nvarchar(100) NOT NULL DEFAULT '',
+    [GradeID] bigint NOT NULL DEFAULT 0,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [QtyOrdered] decimal(18,6) NOT NULL DEFAULT 0,
+    [QtyPicked] decimal(18,6) NOT NULL DEFAULT 0,
+    [QtyShipped] decimal(18,6) NOT NULL DEFAULT 0,
+    [SOHQtyOrdered] decimal(18,6) NOT NULL DEFAULT 0,
+    [SOHQtyShipped] decimal(18,6) NOT NULL DEFAULT 0,
+    [SOHQtyAllocated] decimal(18,6) NOT NULL DEFAULT 0,
+    [PackageID] bigint NOT NULL DEFAULT 0,
+    [ChargeQuantity] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargingUOMID] bigint NOT NULL DEFAULT 0,
+    [PickedFlag] int NOT NULL DEFAULT 0,
+    [ScannedFlag] int NOT NULL DEFAULT 0,
+    [PickProdAltUOMID] bigint NOT NULL DEFAULT 0,
+    [PickUOMPickedQty] decimal(18,6) NOT NULL DEFAULT 0,
+    [PickUOMShippedQty] decimal(18,6) NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [CustomerOrderExtraCharges] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CustomerOrderID] bigint NOT NULL DEFAULT 0,
+    [ChargeID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NULL,
+    [ChargePriority] bigint NOT NULL DEFAULT 0,
+    [ChargeQuantity] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargeRate] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargeUOMID] bigint NOT NULL DEFAULT 0,
+    [ChargeTaxID] bigint NOT NULL DEFAULT 0,
+    [TaxRate] decimal(18,6) NOT NULL DEFAULT 0,
+    [Tax] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargeTotal] decimal(18,6) NOT NULL DEFAULT 0,
+    [ProductGroupID] bigint NOT NULL DEFAULT 0,
+    [ManualOverride] int NOT NULL DEFAULT 0,
+    [AutoPopulated] int NOT NULL DEFAULT 0,
+    [AutoPopulatedByContext] bigint NOT NULL DEFAULT 0,
+    [AutoPopulatedLinkID] bigint NOT NULL DEFAULT 0,
+    [Comment] nvarchar(max) NULL
+)
+GO
+
+-- The packages (cartons, pallets) stock stands in.
+CREATE TABLE [WMS_Package] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PackageNumberID] bigint NOT NULL DEFAULT 0,
+    [Barcode] nvarchar(100) NULL,
+    [PalletNo] nvarchar(100) NULL,
+    [PackageTypeID] bigint NOT NULL DEFAULT 0,
+    [PalletTypeID] bigint NOT NULL DEFAULT 0,
+    [PrincipalID] bigint NOT NULL DEFAULT 0,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [BinLocationID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [IncludeSlipSheet] int NOT NULL DEFAULT 0,
+    [InStocktake] int NOT NULL DEFAULT 0,
+    [IsDespatched] int NOT NULL DEFAULT 0,
+    [IsReserved] int NOT NULL DEFAULT 0,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [DateEntered] datetime NULL
+)
+GO
+
+-- The packages an order (ReferenceTypeID: LANTAVIA.Enums.ReferenceType, ReferenceID) ships in.
+CREATE TABLE [OrderShipmentDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ReferenceTypeID] bigint NOT NULL DEFAULT 0,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [Qty] int NOT NULL DEFAULT 0,
+    [PackageTypeID] bigint NOT NULL DEFAULT 0,
+    [PackageWeight] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalWeight] decimal(18,6) NOT NULL DEFAULT 0,
+    [Length] decimal(18,6) NOT NULL DEFAULT 0,
+    [Width] decimal(18,6) NOT NULL DEFAULT 0,
+    [Height] decimal(18,6) NOT NULL DEFAULT 0,
+    [Volume] decimal(18,6) NOT NULL DEFAULT 0
+)
+GO
+
+-- The physical statuses of a customer order (eCustOrdPhysicalStatus in NumField1).
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_PHYSICAL_STATUS', 'ENTERED', 'Entered', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_PHYSICAL_STATUS', 'CONFIRMED', 'Confirmed', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_PHYSICAL_STATUS', 'PICKJOB', 'Pick job generated', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_PHYSICAL_STATUS', 'PARTPICKED', 'Part picked', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_PHYSICAL_STATUS', 'PICKED', 'Picked', 5)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_PHYSICAL_STATUS', 'DESPATCHED', 'Despatched', 6)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_PHYSICAL_STATUS', 'DELIVERED', 'Delivered', 7)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_PHYSICAL_STATUS', 'CANCELLED', 'Cancelled', 8)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_PHYSICAL_STATUS', 'INTRANSIT', 'In transit', 9)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_PHYSICAL_STATUS', 'EXCEPTION', 'Exception', 10)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_PHYSICAL_STATUS', 'MERGED', 'Merged', 11)
+-- Stock adjustment numbers (clsCommonFunctions.GenerateNumber): length, first number, table, column.
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3], [TextField4]) VALUES ('AUTO_NUMBER', 'STOCK_ADJUSTMENT', 'Stock adjustment', 8, 1, 'WMS_StockAdjustment', 'AdjustmentNo', 'ADJ', '')
+GO
 
 
 -- Finance: invoices, journals, GL

@@ -1,0 +1,126 @@
+Imports Client
+Imports LANTAVIA.Entities
+Imports LANTAVIA.Enums
+
+''' <summary>
+''' Warehouse (job 25): a product's stock in a bin, put in by a stock adjustment and taken out by the
+''' despatch of a picked customer order that the server's queue runs, each test on a stand-in
+''' database of its own (WarehouseJobTestN) with the seed user logged in.
+''' </summary>
+Public Class WarehouseJobTests
+
+    Private Shared _iTest As Integer
+
+    Private _lDebtorID, _lPrincipalID, _lWarehouseID, _lBinID, _lProductID As Long
+
+    Public Sub New()
+        Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
+        _iTest += 1
+        Dim sDatabase As String = "WarehouseJobTest" & _iTest
+        For Each sFile As String In {".sqlite", ".sqlite-wal", ".sqlite-shm"}
+            File.Delete(Path.Combine(Environment.CurrentDirectory, sDatabase & sFile))
+        Next
+        Dim typServerInfo As New IniFile.cls_ServerInfo
+        typServerInfo.Databases.Add(New IniFile.cls_Database With {.ClientIPAddress = "127.0.0.1", .DatabaseName = sDatabase})
+        Assert.True(New IniFile.Processor(New CentralHandlerLibrary.Handler("Test", True, 0, False, "", "")).WriteIniFile(typServerInfo))
+        Assert.True(Mod_Start.Initialise())
+        gchlHandler.SuppressMessages = True
+        Assert.True(gsecSecurity.Login("admin", "admin", False))
+
+        ' What the customer, principal, warehouse, bin and product screens would have saved.
+        With gtypConnection.dbcConnector
+            Assert.True(.ExecSQL("INSERT INTO [Debtor] ([DebtorNo], [DebtorName]) VALUES (@Code, @Name)", New Hashtable From {{"@Code", "CUST1"}, {"@Name", "Customer One"}}))
+            _lDebtorID = .Identity
+            Assert.True(.ExecSQL("INSERT INTO [WMS_Principal] ([CustomerID]) VALUES (@DebtorID)", New Hashtable From {{"@DebtorID", _lDebtorID}}))
+            _lPrincipalID = .Identity
+            Assert.True(.ExecSQL("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES (@Code, @Code)", New Hashtable From {{"@Code", "WH1"}}))
+            _lWarehouseID = .Identity
+            Assert.True(.ExecSQL("INSERT INTO [WMS_BinLocation] ([Code], [Description], [WarehouseID]) VALUES (@Code, @Code, @WarehouseID)", New Hashtable From {{"@Code", "A-01"}, {"@WarehouseID", _lWarehouseID}}))
+            _lBinID = .Identity
+            Assert.True(.ExecSQL("INSERT INTO [Product] ([Code], [ShortDescription], [LongDescription]) VALUES (@Code, @Code, @Code)", New Hashtable From {{"@Code", "BOLT"}}))
+            _lProductID = .Identity
+        End With
+        Assert.True(DBStructure.clsProductWarehouse.InsertWMS_ProdWH(gtypConnection, New cls_WMS_ProdWH With {.ProductID = _lProductID, .WarehouseID = _lWarehouseID, .PrincipalID = _lPrincipalID, .Active = YesNoType.Yes}))
+        gchlHandler.GetMessageHistory()
+    End Sub
+
+    Private Shared Function Scalar(ByVal sSQL As String, Optional ByVal htParameters As Hashtable = Nothing) As Object
+        Return gtypConnection.dbcConnector.GetDataSet(sSQL, "Table", If(htParameters, New Hashtable)).Tables(0).Rows(0)(0)
+    End Function
+
+    ''' <summary>The stock on hand of the product by bin, by batch and in its warehouse.</summary>
+    Private Shared Function Stock() As Decimal()
+        Return {"WMS_ProdWHBatchBin", "WMS_ProdWHBatch", "WMS_ProdWH"}.Select(Function(sTable) CDec(Scalar("SELECT SUM([SOHQty]) FROM [" & sTable & "]"))).ToArray
+    End Function
+
+    ''' <summary>A stock adjustment of dQty into (or out of) the bin, as the stock adjustment screen saves it.</summary>
+    Private Function Adjust(ByVal dQty As Decimal) As Boolean
+        Return DBStructure.clsStockAdjustment.SaveStockAdjustment({New cls_WMS_StockTransaction With {
+            .PrincipalID = _lPrincipalID, .WarehouseID = _lWarehouseID, .ProductID = _lProductID, .BinLocationID = _lBinID, .Qty = dQty, .TransactionQty = dQty,
+            .TransactionType = StockTransType.STOCKADJUST, .TransactionDate = Now, .DocumentDate = Today, .UserID = gchlHandler.UserID, .Reference = "Count"}}, gtypConnection)
+    End Function
+
+    ''' <summary>
+    ''' A customer order of dQty, picked from the bin's stock row, saved as the cross-dock order is and
+    ''' queued for despatch as the pick screens queue it; its ID.
+    ''' </summary>
+    Private Function QueuePickedOrder(ByVal dQty As Double) As Long
+        Dim lBatchBinID As Long = CLng(Scalar("SELECT [ID] FROM [WMS_ProdWHBatchBin]"))
+        Dim typOrder As New cls_CustomerOrder With {.OrderNo = "CO1", .CustomerID = _lDebtorID, .PrincipalID = _lPrincipalID, .WarehouseID = _lWarehouseID,
+            .OrderDate = Today, .DeliveryDate = Today, .DateEntered = Now, .LastUpdated = Now, .WasPicked = YesNoType.Yes, .DeliveryRequired = YesNoType.No,
+            .OperationalStatusID = DBStructure.clsCustomerOrderPhysicalStatusVariables.GetStatusID(eCustOrdPhysicalStatus.Picked, gtypConnection)}
+        typOrder.CustomerOrderLines.Add(New cls_CustomerOrderLine With {.LineNumber = "1", .ProductID = _lProductID, .QtyOrdered = dQty, .SOHQuantity = dQty, .QtyShipped = dQty})
+        With gtypConnection.dbcConnector
+            Assert.True(.BeginTransaction())
+            Assert.True(.ExecTransaction(DBStructure.clsCustomerOrder.GetSQL_Insert_CustomerOrder(typOrder, gtypConnection)))
+            typOrder.ID = .Identity
+            Assert.True(DBStructure.clsCustomerOrder.UpdateCustomerOrder(typOrder, False, False, gtypConnection, Nothing, True))
+            Assert.True(DBStructure.clsCustomerOrderBatchDetail.SaveCustomerOrderBatchDetais(New List(Of cls_CustomerOrderBatchDetail) From {New cls_CustomerOrderBatchDetail With {
+                .CustomerOrderID = typOrder.ID, .CustomerOrderLineID = typOrder.CustomerOrderLines(0).ID, .ProductID = _lProductID, .ProdWHBatchBinID = lBatchBinID,
+                .QtyOrdered = dQty, .SOHQtyOrdered = dQty, .QtyPicked = dQty, .QtyShipped = dQty, .SOHQtyShipped = dQty, .PickedFlag = YesNoType.Yes}}, gtypConnection))
+            Assert.True(.CommitTransaction())
+            Assert.True(.ExecSQL("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [UserID]) VALUES (@Type, @OrderID, @Action, GETDATE(), @UserID)",
+                                 New Hashtable From {{"@Type", CInt(eServerQueueReferenceType.CustomerOrder)}, {"@OrderID", typOrder.ID}, {"@Action", CInt(eServerQueueAction.Despatch)}, {"@UserID", gchlHandler.UserID}}))
+        End With
+        Return typOrder.ID
+    End Function
+
+    <Fact>
+    Public Sub StockAdjustedIntoABin_IsTakenOutByTheServersDespatchOfAPickedOrder()
+        ' Ten in: the bin, the batch and the product's warehouse stock hold them.
+        Assert.True(Adjust(10))
+        Assert.Equal({10D, 10D, 10D}, Stock())
+        Assert.Equal(1L, CLng(Scalar("SELECT COUNT(*) FROM [WMS_StockAdjustmentLine]")))
+
+        ' Four despatched by the server's queue: out of every level, as one despatch transaction, the entry done.
+        Dim lOrderID As Long = QueuePickedOrder(4)
+        DBStructure.clsServerQueue.ProcessQueue(gtypConnection, Nothing, True)
+        Assert.Equal(0L, CLng(Scalar("SELECT COUNT(*) FROM [ServerQueue]")))
+        Assert.Equal({6D, 6D, 6D}, Stock())
+        Assert.Equal(-4D, CDec(Scalar("SELECT [Qty] FROM [WMS_StockTransaction] WHERE [TransactionType] = @Type AND [ReferenceID] = @OrderID",
+                                      New Hashtable From {{"@Type", CInt(StockTransType.STOCKDESPATCH)}, {"@OrderID", lOrderID}})))
+    End Sub
+
+    <Fact>
+    Public Sub StockNeverFallsBelowNothing_AnAdjustmentIsUndone_AndADespatchStaysQueuedWithItsError()
+        Assert.True(Adjust(3))
+
+        ' Taking five of the three: refused, and neither the adjustment nor its transaction stays.
+        Assert.False(Adjust(-5))
+        Assert.Equal({3D, 3D, 3D}, Stock())
+        Assert.Equal(1L, CLng(Scalar("SELECT COUNT(*) FROM [WMS_StockAdjustment]")))
+        Assert.Equal(1L, CLng(Scalar("SELECT COUNT(*) FROM [WMS_StockTransaction]")))
+
+        ' Despatching five: the order is left as it was, the entry stays for another attempt and tells why.
+        QueuePickedOrder(5)
+        DBStructure.clsServerQueue.ProcessQueue(gtypConnection, Nothing, True)
+        Assert.Equal({3D, 3D, 3D}, Stock())
+        Assert.Equal(1L, CLng(Scalar("SELECT COUNT(*) FROM [WMS_StockTransaction]")))
+        Dim dtQueue As DataTable = gtypConnection.dbcConnector.GetDataSet("SELECT [NumberAttempts], [CurrentlyProcessing], [LastError] FROM [ServerQueue]").Tables(0)
+        Assert.Equal(1, dtQueue.Rows.Count)
+        Assert.Equal(1, CInt(dtQueue.Rows(0)("NumberAttempts")))
+        Assert.Equal(0, CInt(dtQueue.Rows(0)("CurrentlyProcessing")))
+        Assert.Contains("holds 3", dtQueue.Rows(0)("LastError").ToString)
+    End Sub
+
+End Class
