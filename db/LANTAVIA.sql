@@ -2142,7 +2142,9 @@ CREATE TABLE [VALLATRO_Formula] (
     [Code] nvarchar(255) NULL,
     [Description] nvarchar(255) NULL,
     [BaseQty] decimal(18,6) NOT NULL DEFAULT 0,
-    [UOMID] bigint NOT NULL DEFAULT 0
+    [UOMID] bigint NOT NULL DEFAULT 0,
+    [Version] int NOT NULL DEFAULT 0,
+    [IsPrototypeFlag] int NOT NULL DEFAULT 0
 )
 GO
 
@@ -3052,6 +3054,50 @@ GO
 
 -- Manufacturing: BOM, jobs, batch cards
 -- @@ job27 tables
+
+CREATE TABLE [MFG_BOM] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Name] nvarchar(255) NULL,
+    [TypeID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [Version] int NOT NULL DEFAULT 0,
+    [DefaultEntry] int NOT NULL DEFAULT 0,
+    [Drawing] nvarchar(255) NULL,
+    [DrawingReference] nvarchar(255) NULL,
+    [Notes] nvarchar(max) NULL,
+    [YearText] nvarchar(255) NULL,
+    [LastUpdated] datetime NULL,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [VALLATRO_FormulaLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [FormulaID] bigint NOT NULL DEFAULT 0,
+    [ParentID] bigint NOT NULL DEFAULT 0,
+    [TopLevel] bigint NOT NULL DEFAULT 0,
+    [SortingPosition] int NOT NULL DEFAULT 0,
+    [MixHeading] int NOT NULL DEFAULT 0,
+    [MixName] nvarchar(255) NULL,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [Quantity] decimal(18,6) NOT NULL DEFAULT 0,
+    [UOMID] bigint NOT NULL DEFAULT 0,
+    [Level] int NOT NULL DEFAULT 0,
+    [OtherFormulaID] bigint NOT NULL DEFAULT 0,
+    [IsPackaging] int NOT NULL DEFAULT 0,
+    [IsPrePack] int NOT NULL DEFAULT 0,
+    [ParentProductID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+-- The product's cost in force on @Date: its latest [ProductCost] row effective by then, else 0.
+CREATE FUNCTION [dbo].[GetProductCost] (@ProductID bigint, @Date datetime)
+RETURNS float
+AS
+BEGIN
+    RETURN ISNULL((SELECT TOP 1 [CostPrice] FROM [ProductCost] WHERE [ProductID] = @ProductID AND [EffectiveDate] <= @Date ORDER BY [EffectiveDate] DESC, [ID] DESC), 0)
+END
+GO
 
 
 -- Messaging and integration: e-mail, notifications, imports
