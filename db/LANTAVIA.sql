@@ -3090,6 +3090,41 @@ CREATE TABLE [VALLATRO_FormulaLine] (
 )
 GO
 
+CREATE TABLE [VALLATRO_BatchCardCompletion] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BatchCardID] bigint NOT NULL DEFAULT 0,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [WorkCentreID] bigint NOT NULL DEFAULT 0,
+    [ShiftID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [UOMID] bigint NOT NULL DEFAULT 0,
+    [EstimatedQty] float NOT NULL DEFAULT 0,
+    [ActualQty] float NOT NULL DEFAULT 0,
+    [ProductCost] float NOT NULL DEFAULT 0,
+    [CompletionDate] datetime NULL,
+    [IsReversed] int NOT NULL DEFAULT 0,
+    [ReverseCompletionID] bigint NOT NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [PackageNumberID] bigint NOT NULL DEFAULT 0,
+    [UseByDate] datetime NULL,
+    [GradeID] bigint NOT NULL DEFAULT 0,
+    [PackageDetailImportID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [VALLATRO_BatchCardMaterial] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BatchCardID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [Quantity] float NOT NULL DEFAULT 0,
+    [UOMID] bigint NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [LineType] int NOT NULL DEFAULT 0,
+    [SOHQuantity] float NOT NULL DEFAULT 0,
+    [ProductCost] float NOT NULL DEFAULT 0
+)
+GO
+
 -- The product's cost in force on @Date: its latest [ProductCost] row effective by then, else 0.
 CREATE FUNCTION [dbo].[GetProductCost] (@ProductID bigint, @Date datetime)
 RETURNS float
@@ -3099,6 +3134,19 @@ BEGIN
 END
 GO
 
+
+-- The statuses of a batch card (NumField1 = eBatchCardStatus).
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BATCH_CARD_STATUS', 'CANCELLED', 'Cancelled', -1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BATCH_CARD_STATUS', 'ENTERED', 'Entered', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BATCH_CARD_STATUS', 'COMPLETED', 'Completed', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BATCH_CARD_STATUS', 'IN_PROGRESS', 'In progress', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BATCH_CARD_STATUS', 'FORECAST', 'Forecast', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BATCH_CARD_STATUS', 'PROPOSED', 'Proposed', 6)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BATCH_CARD_STATUS', 'FORECAST_PROPOSED', 'Forecast proposed', 7)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BATCH_CARD_STATUS', 'FORCED', 'Forced', 10)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BATCH_CARD_STATUS', 'HOLD', 'Hold', 11)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BATCH_CARD_STATUS', 'SCHEDULE', 'Schedule', 12)
+GO
 
 -- Messaging and integration: e-mail, notifications, imports
 -- @@ job28 tables

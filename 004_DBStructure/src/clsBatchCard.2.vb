@@ -193,7 +193,7 @@ Partial Public Class clsBatchCard
                     typBatchCard.MasterBatchID = typMasterBatch.ID
                     ' Every batch created in this loop gets the same number: the top-level batch
                     ' number plus the child level, e.g. "B100-1" for the first level under B100.
-                    typBatchCard.BatchNumber = typParentBatch._OrigBatchNumber & "-" & typBatchCard._ChildLevel
+                    typBatchCard.BatchNumber = typBatchCard._OrigBatchNumber & "-" & typBatchCard._ChildLevel
                     blnSuccess = InsertVALLATRO_BatchCard(typBatchCard, lstUseFormWorkCentres, typConnection, True, True, Nothing, lTopMostBatchCardID, False, Nothing, Nothing, Nothing, 0)
                     If Not blnSuccess Then
                         Return False

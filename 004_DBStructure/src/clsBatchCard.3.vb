@@ -145,7 +145,7 @@ Partial Public Class clsBatchCard
         Dim sSQL As String = " SELECT BC.*, PRD.[Code] AS [_ProductCode], PRD.[LongDescription] AS [_ProductDesc], PRD.[ShortDescription] AS [_ProductShortDesc], UOM.[Code] AS [_UOMCode] "
         sSQL &= " FROM [VALLATRO_BatchCard] BC "
         sSQL &= " LEFT JOIN [Product] PRD ON PRD.[ID] = BC.[ProductID] "
-        sSQL &= " LEFT JOIN [ProdAltUOM] UOM ON UOM.[ID] = BC.[UOMID] "
+        sSQL &= " LEFT JOIN [Param] UOM ON UOM.[ID] = BC.[UOMID] "
         Return sSQL & " " & sCondition
     End Function
 

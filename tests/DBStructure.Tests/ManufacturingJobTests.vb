@@ -68,4 +68,62 @@ Public Class ManufacturingJobTests
         Assert.Equal(typFrame2.ID, DBStructure.clsBOM.GetDefaultBOMID(lFrame, gtypConnection))
     End Sub
 
+    ''' <summary>A formula line as the formula screen saves it (clsFormulaLine's own insert).</summary>
+    Private Shared Sub AddFormulaLine(ByVal lFormulaID As Long, ByVal iPosition As Integer, ByVal lProductID As Long, ByVal decQty As Decimal, ByVal lUOMID As Long, Optional ByVal lOtherFormulaID As Long = 0)
+        Dim typLine As New cls_VALLATRO_FormulaLine With {.FormulaID = lFormulaID, .SortingPosition = iPosition, .ProductID = lProductID, .Quantity = decQty, .UOMID = lUOMID, .OtherFormulaID = lOtherFormulaID}
+        Assert.True(gtypConnection.dbcConnector.ExecSQL(DBStructure.clsFormulaLine.GetSQL_Insert_VALLATRO_FormulaLine(typLine, gtypConnection)))
+    End Sub
+
+    <Fact(Skip:="Waits for [WMS_ProdWH] (job 25) and for the stand-in to run UPDATE .. FROM .. LEFT JOIN (clsBatchCardProduct.GetSQL_UpdateCompletedQty)")>
+    Public Sub BatchCard_OfAFormula_MakesTheCardOfItsMadeIngredient_WithScaledLines()
+        With gtypConnection.dbcConnector
+            Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description]) VALUES ('UNIT_OF_MEASURE', 'KG', 'Kilogram')"))
+            Dim lKG As Long = .Identity
+            Dim lPaint As Long = AddProduct("PAINT", True)
+            Dim lBase As Long = AddProduct("BASE", True)
+            Dim lPigment As Long = AddProduct("PIGMENT", False)
+            Dim lResin As Long = AddProduct("RESIN", False)
+            Dim lSolvent As Long = AddProduct("SOLVENT", False)
+            For Each lProduct As Long In {lPaint, lBase, lPigment, lResin, lSolvent}
+                Assert.True(.ExecSQL("INSERT INTO [ProdAltUOM] ([ProductID], [UOMID], [ConversionQty]) VALUES (@ProductID, @UOMID, 1)", New Hashtable From {{"@ProductID", lProduct}, {"@UOMID", lKG}}))
+            Next
+            Assert.True(.ExecSQL("INSERT INTO [MFG_WorkCentre] ([Code], [Description]) VALUES ('MIX', 'Mixer')"))
+            Dim lMixer As Long = .Identity
+
+            ' The base: 10 kg of 6 resin and 4 solvent, the resin with 10% wastage; made on the mixer.
+            Assert.True(.ExecSQL("INSERT INTO [VALLATRO_Formula] ([Code], [Description], [BaseQty], [UOMID]) VALUES ('BASE', 'Base', 10, @UOMID)", New Hashtable From {{"@UOMID", lKG}}))
+            Dim lBaseFormula As Long = .Identity
+            AddFormulaLine(lBaseFormula, 1, lResin, 6, lKG)
+            AddFormulaLine(lBaseFormula, 2, lSolvent, 4, lKG)
+            Assert.True(.ExecSQL("INSERT INTO [VALLATRO_Wastage] ([FormulaID], [FinishedProductID], [ProductID], [Wastage]) VALUES (@FormulaID, @Base, @Resin, 10)", New Hashtable From {{"@FormulaID", lBaseFormula}, {"@Base", lBase}, {"@Resin", lResin}}))
+            Assert.True(.ExecSQL("INSERT INTO [VALLATRO_FMWorkCentre] ([FormulaID], [WorkCentreID], [CapacityUOMID], [IsDefault]) VALUES (@FormulaID, @WorkCentreID, @UOMID, 1)", New Hashtable From {{"@FormulaID", lBaseFormula}, {"@WorkCentreID", lMixer}, {"@UOMID", lKG}}))
+            Assert.True(.ExecSQL("INSERT INTO [VALLATRO_Procedure] ([FormulaID], [DefaultEntry], [IssueNo], [WarehouseID]) VALUES (@FormulaID, 1, 1, 5)", New Hashtable From {{"@FormulaID", lBaseFormula}}))
+
+            ' The paint: 100 kg of 40 base (made by its formula) and 60 pigment.
+            Assert.True(.ExecSQL("INSERT INTO [VALLATRO_Formula] ([Code], [Description], [BaseQty], [UOMID]) VALUES ('PAINT', 'Paint', 100, @UOMID)", New Hashtable From {{"@UOMID", lKG}}))
+            Dim lPaintFormula As Long = .Identity
+            AddFormulaLine(lPaintFormula, 1, lBase, 40, lKG, lBaseFormula)
+            AddFormulaLine(lPaintFormula, 2, lPigment, 60, lKG)
+
+            ' A card for 200 kg of paint, its lines from the formula, and the cards below it made too.
+            Dim typCard As New cls_VALLATRO_BatchCard With {.BatchNumber = "B100", .FormulaID = lPaintFormula, .ProductID = lPaint, .Quantity = 200, .FormulaQty = 200, .UOMID = lKG,
+                                                            .WarehouseID = 5, .ScheduledDate = Today, ._CreateSubBatches = True, ._CreateAllLevels = True}
+            typCard.Formula = DBStructure.clsFormula.GetVALLATRO_Formula(lPaintFormula, gtypConnection, True, False)
+            Dim dtvParts As DataView = DBStructure.clsBatchCardLine.InitialisePartsDataview(gtypConnection)
+            DBStructure.clsBatchCard.GetPartsList(typCard, Nothing, dtvParts, typCard.FormulaQty, Nothing, gtypConnection, False, False, Nothing)
+            typCard.BatchLines = Enumerable.Range(0, dtvParts.Count).Select(Function(i) DBStructure.clsBatchCardLine.Populate_VALLATRO_BatchCardLine(dtvParts, gtypConnection, i)).ToArray
+            Assert.True(DBStructure.clsBatchCard.InsertVALLATRO_BatchCard(typCard, Nothing, gtypConnection, False, False, bMakeThisTheTop:=True))
+
+            Dim dtsCards As DataSet = .GetDataSet("SELECT [ID], [BatchNumber] FROM [VALLATRO_BatchCard] ORDER BY [ID]")
+            Assert.Equal({"B100", "B100-1"}, dtsCards.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r("BatchNumber").ToString))
+            Dim typSub As cls_VALLATRO_BatchCard = DBStructure.clsBatchCard.GetVALLATRO_BatchCard(CLng(dtsCards.Tables(0).Rows(1)("ID")), gtypConnection)
+            Assert.Equal({lBase, lBaseFormula, typCard.ID, typCard.ID}, {typSub.ProductID, typSub.FormulaID, typSub.ParentBatchCardID, typSub.TopMostBatchCardID})
+            Assert.Equal(80D, typSub.FormulaQty)
+
+            Dim sLines As String = "SELECT [ProductID], [StdQuantity] FROM [VALLATRO_BatchCardLine] WHERE [BatchCardID] = @BatchCardID ORDER BY [ID]"
+            Assert.Equal({lBase & "=80", lPigment & "=120"}, .GetDataSet(sLines, "Table", New Hashtable From {{"@BatchCardID", typCard.ID}}).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString & "=" & CDec(r(1)).ToString("0.###")))
+            Assert.Equal({lResin & "=52.8", lSolvent & "=32"}, .GetDataSet(sLines, "Table", New Hashtable From {{"@BatchCardID", typSub.ID}}).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString & "=" & CDec(r(1)).ToString("0.###")))
+        End With
+    End Sub
+
 End Class
