@@ -3125,6 +3125,96 @@ CREATE TABLE [VALLATRO_BatchCardMaterial] (
 )
 GO
 
+CREATE TABLE [MFG_ProductionLineYear] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductionLineID] bigint NOT NULL DEFAULT 0,
+    [Name] nvarchar(255) NULL,
+    [StartDate] datetime NULL,
+    [EndDate] datetime NULL,
+    [NoOfPeriods] bigint NOT NULL DEFAULT 0,
+    [ParentYearID] bigint NOT NULL DEFAULT 0,
+    [RevisionNumber] int NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [MFG_ProductionLineCalendar] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductionLineYearID] bigint NOT NULL DEFAULT 0,
+    [PeriodCode] nvarchar(255) NULL,
+    [PeriodName] nvarchar(255) NULL,
+    [PeriodShortName] nvarchar(255) NULL,
+    [PeriodStartDate] datetime NULL,
+    [PeriodEndDate] datetime NULL,
+    [PeriodStatusID] bigint NOT NULL DEFAULT 0,
+    [DefaultDailyQty] decimal(18,6) NOT NULL DEFAULT 0,
+    [DefaultDailyStages] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MFG_ProductionLineDay] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductionLineYearID] bigint NOT NULL DEFAULT 0,
+    [DayDate] datetime NULL,
+    [UnAvailableStatusID] bigint NOT NULL DEFAULT 0,
+    [DefaultDailyQty] float NOT NULL DEFAULT 0,
+    [DefaultDailyStages] int NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [MFG_ProductionLineCycle] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductLineID] bigint NOT NULL DEFAULT 0,
+    [Revision] int NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [MFG_ProductionLineCycleLines] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductLineCycleID] bigint NOT NULL DEFAULT 0,
+    [ProductionLineID] bigint NOT NULL DEFAULT 0,
+    [ProductGroupID] bigint NOT NULL DEFAULT 0,
+    [Position] int NOT NULL DEFAULT 0,
+    [Qty] float NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MFG_ProductionLineCycleVariant] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductLineCycleLineID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [BOMID] bigint NOT NULL DEFAULT 0,
+    [Position] int NOT NULL DEFAULT 0,
+    [Qty] float NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MFG_ProductionSchedule] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ScheduleDate] datetime NULL,
+    [VIN] nvarchar(255) NULL,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [BOMID] bigint NOT NULL DEFAULT 0,
+    [RunNumber] nvarchar(255) NULL,
+    [OnLineDate] datetime NULL,
+    [OffLineDate] datetime NULL,
+    [OnLineSequence] int NOT NULL DEFAULT 0,
+    [AssemblyOrder] int NOT NULL DEFAULT 0,
+    [ProductionLineID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [SalesOrderID] bigint NOT NULL DEFAULT 0,
+    [IsRecalculateDates] int NOT NULL DEFAULT 0,
+    [IsCancelled] int NOT NULL DEFAULT 0,
+    [ProductionLineCycleVariantID] bigint NOT NULL DEFAULT 0
+)
+GO
+
 -- The product's cost in force on @Date: its latest [ProductCost] row effective by then, else 0.
 CREATE FUNCTION [dbo].[GetProductCost] (@ProductID bigint, @Date datetime)
 RETURNS float

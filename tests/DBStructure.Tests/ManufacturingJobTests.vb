@@ -126,4 +126,45 @@ Public Class ManufacturingJobTests
         End With
     End Sub
 
+    <Fact>
+    Public Sub ProductionSchedule_FillsTheLinesDaysWithTheCycle_AndSkipsUnavailableDays()
+        Dim dteStart As Date = New Date(2026, 3, 2)
+        With gtypConnection.dbcConnector
+            ' The parameters the production screens keep: the line, the first stage, the VIN series and the run numbers.
+            Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description]) VALUES ('MFG_PRODUCTION_LINE', 'LINE1', 'Line 1')"))
+            Dim lLine As Long = .Identity
+            Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description], [FlagField1]) VALUES ('MFG_PRODUCTION_STAGE', 'ONLINE', 'On line', 1)"))
+            Dim lStage As Long = .Identity
+            Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [DateField1]) VALUES ('VIN_PREFIX', 'VIN', 'VIN prefix', 100, 0, @From)", New Hashtable From {{"@From", dteStart.AddYears(-1)}}))
+            Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2]) VALUES ('AUTO_NUMBER', 'VIN_NUMBER', 'VIN', 6, 1, 'MFG_ProductionSchedule', 'VIN')"))
+            Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2]) VALUES ('AUTO_NUMBER', 'MFG_RUN_NUMBER', 'Run number', 6, 1, 'MFG_ProductionSchedule', 'RunNumber')"))
+            Dim lVan As Long = AddProduct("VAN", True)
+            Dim lUte As Long = AddProduct("UTE", True)
+
+            ' The line's year and days: two a day, two stages on the line, the third day unavailable.
+            Assert.True(.ExecSQL("INSERT INTO [MFG_ProductionLineYear] ([ProductionLineID], [Name], [StartDate], [EndDate]) VALUES (@Line, '2026', @Start, @End)", New Hashtable From {{"@Line", lLine}, {"@Start", New Date(2026, 1, 1)}, {"@End", New Date(2026, 12, 31)}}))
+            Dim lYear As Long = .Identity
+            Assert.True(.ExecSQL("INSERT INTO [MFG_ProductionLineCalendar] ([ProductionLineYearID], [PeriodStartDate], [PeriodEndDate], [DefaultDailyQty], [DefaultDailyStages]) VALUES (@Year, @Start, @End, 2, 2)", New Hashtable From {{"@Year", lYear}, {"@Start", New Date(2026, 1, 1)}, {"@End", New Date(2026, 12, 31)}}))
+            For iDay As Integer = 0 To 4
+                Assert.True(.ExecSQL("INSERT INTO [MFG_ProductionLineDay] ([ProductionLineYearID], [DayDate], [UnAvailableStatusID], [DefaultDailyQty]) VALUES (@Year, @Day, @Unavailable, @Qty)",
+                                     New Hashtable From {{"@Year", lYear}, {"@Day", dteStart.AddDays(iDay)}, {"@Unavailable", If(iDay = 2, 1, 0)}, {"@Qty", If(iDay = 2, 0, 2)}}))
+            Next
+
+            ' The cycle: three vans, then a ute.
+            Assert.True(.ExecSQL("INSERT INTO [MFG_ProductionLineCycle] ([ProductLineID]) VALUES (@Line)", New Hashtable From {{"@Line", lLine}}))
+            Assert.True(.ExecSQL("INSERT INTO [MFG_ProductionLineCycleLines] ([ProductLineCycleID], [ProductionLineID], [Position], [Qty]) VALUES (@Cycle, @Line, 1, 4)", New Hashtable From {{"@Cycle", .Identity}, {"@Line", lLine}}))
+            Dim lCycleLine As Long = .Identity
+            Assert.True(.ExecSQL("INSERT INTO [MFG_ProductionLineCycleVariant] ([ProductLineCycleLineID], [ProductID], [Position], [Qty]) VALUES (@CycleLine, @Van, 1, 3), (@CycleLine, @Ute, 2, 1)", New Hashtable From {{"@CycleLine", lCycleLine}, {"@Van", lVan}, {"@Ute", lUte}}))
+
+            Assert.True(New DBStructure.clsMFG_ProductionSchedule().Generate_ProductionSchedule(gtypConnection, lLine, dteStart))
+
+            Dim dtsSchedule As DataSet = .GetDataSet("SELECT [ProductID], [OnLineDate], [OnLineSequence], [OffLineDate], [StatusID], [RunNumber], [VIN] FROM [MFG_ProductionSchedule] ORDER BY [ID]")
+            Assert.Equal({lVan & " 2/3 1 3/3", lVan & " 2/3 2 3/3", lVan & " 3/3 1 5/3", lUte & " 3/3 2 5/3"},
+                         dtsSchedule.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r("ProductID").ToString & " " & CDate(r("OnLineDate")).ToString("d/M") & " " & r("OnLineSequence").ToString & " " & CDate(r("OffLineDate")).ToString("d/M")))
+            Assert.Equal({lStage}, dtsSchedule.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) CLng(r("StatusID"))).Distinct)
+            Assert.Equal(1, dtsSchedule.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r("RunNumber").ToString).Distinct.Count)
+            Assert.Equal({"VIN000100", "VIN000101", "VIN000102", "VIN000103"}, dtsSchedule.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r("VIN").ToString))
+        End With
+    End Sub
+
 End Class
