@@ -1,10 +1,10 @@
 Imports Client
 Imports LANTAVIA.Entities
-Imports LANTAVIA.Enums
 
 ''' <summary>
-''' Manufacturing (job 27) on the stand-in, through the client's connection: bills of materials
-''' saved as their tree and read back with their sub-assemblies expanded.
+''' Manufacturing (job 27) on the stand-in, through the client's connection: a bill of materials
+''' saved as its tree and read back with its sub-assemblies expanded, a batch card of a formula with
+''' the card of its made ingredient, and a production line's schedule generated from its cycle.
 ''' </summary>
 Public Class ManufacturingJobTests
 
