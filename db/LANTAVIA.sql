@@ -2142,7 +2142,9 @@ CREATE TABLE [VALLATRO_Formula] (
     [Code] nvarchar(255) NULL,
     [Description] nvarchar(255) NULL,
     [BaseQty] decimal(18,6) NOT NULL DEFAULT 0,
-    [UOMID] bigint NOT NULL DEFAULT 0
+    [UOMID] bigint NOT NULL DEFAULT 0,
+    [Version] int NOT NULL DEFAULT 0,
+    [IsPrototypeFlag] int NOT NULL DEFAULT 0
 )
 GO
 
@@ -3769,6 +3771,188 @@ GO
 -- Manufacturing: BOM, jobs, batch cards
 -- @@ job27 tables
 
+CREATE TABLE [MFG_BOM] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Name] nvarchar(255) NULL,
+    [TypeID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [Version] int NOT NULL DEFAULT 0,
+    [DefaultEntry] int NOT NULL DEFAULT 0,
+    [Drawing] nvarchar(255) NULL,
+    [DrawingReference] nvarchar(255) NULL,
+    [Notes] nvarchar(max) NULL,
+    [YearText] nvarchar(255) NULL,
+    [LastUpdated] datetime NULL,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [VALLATRO_FormulaLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [FormulaID] bigint NOT NULL DEFAULT 0,
+    [ParentID] bigint NOT NULL DEFAULT 0,
+    [TopLevel] bigint NOT NULL DEFAULT 0,
+    [SortingPosition] int NOT NULL DEFAULT 0,
+    [MixHeading] int NOT NULL DEFAULT 0,
+    [MixName] nvarchar(255) NULL,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [Quantity] decimal(18,6) NOT NULL DEFAULT 0,
+    [UOMID] bigint NOT NULL DEFAULT 0,
+    [Level] int NOT NULL DEFAULT 0,
+    [OtherFormulaID] bigint NOT NULL DEFAULT 0,
+    [IsPackaging] int NOT NULL DEFAULT 0,
+    [IsPrePack] int NOT NULL DEFAULT 0,
+    [ParentProductID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [VALLATRO_BatchCardCompletion] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BatchCardID] bigint NOT NULL DEFAULT 0,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [WorkCentreID] bigint NOT NULL DEFAULT 0,
+    [ShiftID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [UOMID] bigint NOT NULL DEFAULT 0,
+    [EstimatedQty] float NOT NULL DEFAULT 0,
+    [ActualQty] float NOT NULL DEFAULT 0,
+    [ProductCost] float NOT NULL DEFAULT 0,
+    [CompletionDate] datetime NULL,
+    [IsReversed] int NOT NULL DEFAULT 0,
+    [ReverseCompletionID] bigint NOT NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [PackageNumberID] bigint NOT NULL DEFAULT 0,
+    [UseByDate] datetime NULL,
+    [GradeID] bigint NOT NULL DEFAULT 0,
+    [PackageDetailImportID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [VALLATRO_BatchCardMaterial] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BatchCardID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [Quantity] float NOT NULL DEFAULT 0,
+    [UOMID] bigint NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [LineType] int NOT NULL DEFAULT 0,
+    [SOHQuantity] float NOT NULL DEFAULT 0,
+    [ProductCost] float NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MFG_ProductionLineYear] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductionLineID] bigint NOT NULL DEFAULT 0,
+    [Name] nvarchar(255) NULL,
+    [StartDate] datetime NULL,
+    [EndDate] datetime NULL,
+    [NoOfPeriods] bigint NOT NULL DEFAULT 0,
+    [ParentYearID] bigint NOT NULL DEFAULT 0,
+    [RevisionNumber] int NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [MFG_ProductionLineCalendar] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductionLineYearID] bigint NOT NULL DEFAULT 0,
+    [PeriodCode] nvarchar(255) NULL,
+    [PeriodName] nvarchar(255) NULL,
+    [PeriodShortName] nvarchar(255) NULL,
+    [PeriodStartDate] datetime NULL,
+    [PeriodEndDate] datetime NULL,
+    [PeriodStatusID] bigint NOT NULL DEFAULT 0,
+    [DefaultDailyQty] decimal(18,6) NOT NULL DEFAULT 0,
+    [DefaultDailyStages] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MFG_ProductionLineDay] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductionLineYearID] bigint NOT NULL DEFAULT 0,
+    [DayDate] datetime NULL,
+    [UnAvailableStatusID] bigint NOT NULL DEFAULT 0,
+    [DefaultDailyQty] float NOT NULL DEFAULT 0,
+    [DefaultDailyStages] int NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [MFG_ProductionLineCycle] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductLineID] bigint NOT NULL DEFAULT 0,
+    [Revision] int NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [MFG_ProductionLineCycleLines] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductLineCycleID] bigint NOT NULL DEFAULT 0,
+    [ProductionLineID] bigint NOT NULL DEFAULT 0,
+    [ProductGroupID] bigint NOT NULL DEFAULT 0,
+    [Position] int NOT NULL DEFAULT 0,
+    [Qty] float NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MFG_ProductionLineCycleVariant] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductLineCycleLineID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [BOMID] bigint NOT NULL DEFAULT 0,
+    [Position] int NOT NULL DEFAULT 0,
+    [Qty] float NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MFG_ProductionSchedule] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ScheduleDate] datetime NULL,
+    [VIN] nvarchar(255) NULL,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [BOMID] bigint NOT NULL DEFAULT 0,
+    [RunNumber] nvarchar(255) NULL,
+    [OnLineDate] datetime NULL,
+    [OffLineDate] datetime NULL,
+    [OnLineSequence] int NOT NULL DEFAULT 0,
+    [AssemblyOrder] int NOT NULL DEFAULT 0,
+    [ProductionLineID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [SalesOrderID] bigint NOT NULL DEFAULT 0,
+    [IsRecalculateDates] int NOT NULL DEFAULT 0,
+    [IsCancelled] int NOT NULL DEFAULT 0,
+    [ProductionLineCycleVariantID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+-- The product's cost in force on @Date: its latest [ProductCost] row effective by then, else 0.
+CREATE FUNCTION [dbo].[GetProductCost] (@ProductID bigint, @Date datetime)
+RETURNS float
+AS
+BEGIN
+    RETURN ISNULL((SELECT TOP 1 [CostPrice] FROM [ProductCost] WHERE [ProductID] = @ProductID AND [EffectiveDate] <= @Date ORDER BY [EffectiveDate] DESC, [ID] DESC), 0)
+END
+GO
+
+
+-- The statuses of a batch card (NumField1 = eBatchCardStatus).
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BATCH_CARD_STATUS', 'CANCELLED', 'Cancelled', -1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BATCH_CARD_STATUS', 'ENTERED', 'Entered', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BATCH_CARD_STATUS', 'COMPLETED', 'Completed', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BATCH_CARD_STATUS', 'IN_PROGRESS', 'In progress', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BATCH_CARD_STATUS', 'FORECAST', 'Forecast', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BATCH_CARD_STATUS', 'PROPOSED', 'Proposed', 6)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BATCH_CARD_STATUS', 'FORECAST_PROPOSED', 'Forecast proposed', 7)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BATCH_CARD_STATUS', 'FORCED', 'Forced', 10)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BATCH_CARD_STATUS', 'HOLD', 'Hold', 11)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BATCH_CARD_STATUS', 'SCHEDULE', 'Schedule', 12)
+GO
 
 -- Messaging and integration: e-mail, notifications, imports
 -- @@ job28 tables

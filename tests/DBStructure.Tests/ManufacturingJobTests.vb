@@ -1,0 +1,170 @@
+Imports Client
+Imports LANTAVIA.Entities
+
+''' <summary>
+''' Manufacturing (job 27) on the stand-in, through the client's connection: a bill of materials
+''' saved as its tree and read back with its sub-assemblies expanded, a batch card of a formula with
+''' the card of its made ingredient, and a production line's schedule generated from its cycle.
+''' </summary>
+Public Class ManufacturingJobTests
+
+    Public Sub New()
+        Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
+        For Each sFile As String In {".sqlite", ".sqlite-wal", ".sqlite-shm"}
+            File.Delete(Path.Combine(Environment.CurrentDirectory, "ManufacturingJobTest" & sFile))
+        Next
+        Dim typServerInfo As New IniFile.cls_ServerInfo
+        typServerInfo.Databases.Add(New IniFile.cls_Database With {.ClientIPAddress = "127.0.0.1", .DatabaseName = "ManufacturingJobTest"})
+        Assert.True(New IniFile.Processor(New CentralHandlerLibrary.Handler("Test", True, 0, False, "", "")).WriteIniFile(typServerInfo))
+        Assert.True(Mod_Start.Initialise())
+        gchlHandler.SuppressMessages = True
+    End Sub
+
+    ''' <summary>A product as the product screen leaves it; bMake marks one that is made here.</summary>
+    Private Shared Function AddProduct(ByVal sCode As String, ByVal bMake As Boolean) As Long
+        With gtypConnection.dbcConnector
+            Assert.True(.ExecSQL("INSERT INTO [Product] ([Code], [LongDescription], [MakeItem]) VALUES (@Code, @Code, @MakeItem)", New Hashtable From {{"@Code", sCode}, {"@MakeItem", If(bMake, 1, 0)}}))
+            Return .Identity
+        End With
+    End Function
+
+    ''' <summary>A new process line as the BOM screen's tree hands it over: ID a temporary number.</summary>
+    Private Shared Function NewProcess(ByVal lTempID As Long, ByVal lParentID As Long, ByVal lProductID As Long, ByVal decQty As Decimal, Optional ByVal lOtherBOMID As Long = 0) As cls_MFG_BOMProcess
+        Return New cls_MFG_BOMProcess With {.ID = lTempID, .ParentID = lParentID, .TopLevel = If(lParentID = 0, 1, 0), .SortingPosition = lTempID,
+                                            .ProductID = lProductID, .Quantity = decQty, .OtherBOMID = lOtherBOMID, ._IsNew = True}
+    End Function
+
+    <Fact>
+    Public Sub BillOfMaterials_SavesItsTree_AndReadsBackWithSubAssembliesScaled()
+        Dim lChair As Long = AddProduct("CHAIR", True)
+        Dim lFrame As Long = AddProduct("FRAME", True)
+        Dim lLeg As Long = AddProduct("LEG", False)
+        Dim lScrew As Long = AddProduct("SCREW", False)
+        Dim lSeat As Long = AddProduct("SEAT", False)
+
+        ' The frame: four legs under its top line, and eight screws hung on the top line by -1.
+        Dim typFrame As New cls_MFG_BOM With {.Name = "FRAME", .ProductID = lFrame, .DefaultEntry = 1,
+            .Processes = {NewProcess(1, 0, lFrame, 1), NewProcess(2, 1, lLeg, 4), NewProcess(3, -1, lScrew, 8)}}
+        Assert.True(DBStructure.clsBOM.InsertMFG_BOM(typFrame, gtypConnection))
+        Dim lFrameTop As Long = typFrame.Processes(0).ID
+        Dim dtsFrame As DataSet = gtypConnection.dbcConnector.GetDataSet("SELECT [ProductID], [ParentID] FROM [MFG_BOMProcess] WHERE [BOMID] = @BOMID ORDER BY [SortingPosition]", "Table", New Hashtable From {{"@BOMID", typFrame.ID}})
+        Assert.Equal({"0", lFrameTop.ToString, lFrameTop.ToString}, dtsFrame.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r("ParentID").ToString))
+
+        ' The chair: two frames (the frame's BOM nested in) and a seat.
+        Dim typChair As New cls_MFG_BOM With {.Name = "CHAIR", .ProductID = lChair, .DefaultEntry = 1,
+            .Processes = {NewProcess(1, 0, lChair, 1), NewProcess(2, 1, lFrame, 2, typFrame.ID), NewProcess(3, 1, lSeat, 1)}}
+        Assert.True(DBStructure.clsBOM.InsertMFG_BOM(typChair, gtypConnection))
+
+        Dim typRead As cls_MFG_BOM = DBStructure.clsBOM.GetMFG_BOM(" WHERE [ID] = " & typChair.ID, False, gtypConnection)
+        Assert.Equal(1, typRead.Version)
+        Assert.Equal({lChair, lFrame, lLeg, lScrew, lSeat}, typRead.Processes.Select(Function(p) p.ProductID))
+        Assert.Equal({1D, 2D, 8D, 16D, 1D}, typRead.Processes.Select(Function(p) p.SOHQuantity))
+
+        ' A second frame BOM as default: the next version, and the first is no longer the default.
+        Dim typFrame2 As New cls_MFG_BOM With {.Name = "FRAME", .ProductID = lFrame, .DefaultEntry = 1, .Processes = {NewProcess(1, 0, lFrame, 1)}}
+        Assert.True(DBStructure.clsBOM.InsertMFG_BOM(typFrame2, gtypConnection))
+        Assert.Equal(2, DBStructure.clsBOM.GetBOMHeader(typFrame2.ID, gtypConnection).Version)
+        Assert.Equal(0, DBStructure.clsBOM.GetBOMHeader(typFrame.ID, gtypConnection).DefaultEntry)
+        Assert.Equal(typFrame2.ID, DBStructure.clsBOM.GetDefaultBOMID(lFrame, gtypConnection))
+    End Sub
+
+    ''' <summary>A formula line as the formula screen saves it (clsFormulaLine's own insert).</summary>
+    Private Shared Sub AddFormulaLine(ByVal lFormulaID As Long, ByVal iPosition As Integer, ByVal lProductID As Long, ByVal decQty As Decimal, ByVal lUOMID As Long, Optional ByVal lOtherFormulaID As Long = 0)
+        Dim typLine As New cls_VALLATRO_FormulaLine With {.FormulaID = lFormulaID, .SortingPosition = iPosition, .ProductID = lProductID, .Quantity = decQty, .UOMID = lUOMID, .OtherFormulaID = lOtherFormulaID}
+        Assert.True(gtypConnection.dbcConnector.ExecSQL(DBStructure.clsFormulaLine.GetSQL_Insert_VALLATRO_FormulaLine(typLine, gtypConnection)))
+    End Sub
+
+    <Fact(Skip:="Waits for [WMS_ProdWH] (job 25) and for the stand-in to run UPDATE .. FROM .. LEFT JOIN (clsBatchCardProduct.GetSQL_UpdateCompletedQty)")>
+    Public Sub BatchCard_OfAFormula_MakesTheCardOfItsMadeIngredient_WithScaledLines()
+        With gtypConnection.dbcConnector
+            Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description]) VALUES ('UNIT_OF_MEASURE', 'KG', 'Kilogram')"))
+            Dim lKG As Long = .Identity
+            Dim lPaint As Long = AddProduct("PAINT", True)
+            Dim lBase As Long = AddProduct("BASE", True)
+            Dim lPigment As Long = AddProduct("PIGMENT", False)
+            Dim lResin As Long = AddProduct("RESIN", False)
+            Dim lSolvent As Long = AddProduct("SOLVENT", False)
+            For Each lProduct As Long In {lPaint, lBase, lPigment, lResin, lSolvent}
+                Assert.True(.ExecSQL("INSERT INTO [ProdAltUOM] ([ProductID], [UOMID], [ConversionQty]) VALUES (@ProductID, @UOMID, 1)", New Hashtable From {{"@ProductID", lProduct}, {"@UOMID", lKG}}))
+            Next
+            Assert.True(.ExecSQL("INSERT INTO [MFG_WorkCentre] ([Code], [Description]) VALUES ('MIX', 'Mixer')"))
+            Dim lMixer As Long = .Identity
+
+            ' The base: 10 kg of 6 resin and 4 solvent, the resin with 10% wastage; made on the mixer.
+            Assert.True(.ExecSQL("INSERT INTO [VALLATRO_Formula] ([Code], [Description], [BaseQty], [UOMID]) VALUES ('BASE', 'Base', 10, @UOMID)", New Hashtable From {{"@UOMID", lKG}}))
+            Dim lBaseFormula As Long = .Identity
+            AddFormulaLine(lBaseFormula, 1, lResin, 6, lKG)
+            AddFormulaLine(lBaseFormula, 2, lSolvent, 4, lKG)
+            Assert.True(.ExecSQL("INSERT INTO [VALLATRO_Wastage] ([FormulaID], [FinishedProductID], [ProductID], [Wastage]) VALUES (@FormulaID, @Base, @Resin, 10)", New Hashtable From {{"@FormulaID", lBaseFormula}, {"@Base", lBase}, {"@Resin", lResin}}))
+            Assert.True(.ExecSQL("INSERT INTO [VALLATRO_FMWorkCentre] ([FormulaID], [WorkCentreID], [CapacityUOMID], [IsDefault]) VALUES (@FormulaID, @WorkCentreID, @UOMID, 1)", New Hashtable From {{"@FormulaID", lBaseFormula}, {"@WorkCentreID", lMixer}, {"@UOMID", lKG}}))
+            Assert.True(.ExecSQL("INSERT INTO [VALLATRO_Procedure] ([FormulaID], [DefaultEntry], [IssueNo], [WarehouseID]) VALUES (@FormulaID, 1, 1, 5)", New Hashtable From {{"@FormulaID", lBaseFormula}}))
+
+            ' The paint: 100 kg of 40 base (made by its formula) and 60 pigment.
+            Assert.True(.ExecSQL("INSERT INTO [VALLATRO_Formula] ([Code], [Description], [BaseQty], [UOMID]) VALUES ('PAINT', 'Paint', 100, @UOMID)", New Hashtable From {{"@UOMID", lKG}}))
+            Dim lPaintFormula As Long = .Identity
+            AddFormulaLine(lPaintFormula, 1, lBase, 40, lKG, lBaseFormula)
+            AddFormulaLine(lPaintFormula, 2, lPigment, 60, lKG)
+
+            ' A card for 200 kg of paint, its lines from the formula, and the cards below it made too.
+            Dim typCard As New cls_VALLATRO_BatchCard With {.BatchNumber = "B100", .FormulaID = lPaintFormula, .ProductID = lPaint, .Quantity = 200, .FormulaQty = 200, .UOMID = lKG,
+                                                            .WarehouseID = 5, .ScheduledDate = Today, ._CreateSubBatches = True, ._CreateAllLevels = True}
+            typCard.Formula = DBStructure.clsFormula.GetVALLATRO_Formula(lPaintFormula, gtypConnection, True, False)
+            Dim dtvParts As DataView = DBStructure.clsBatchCardLine.InitialisePartsDataview(gtypConnection)
+            DBStructure.clsBatchCard.GetPartsList(typCard, Nothing, dtvParts, typCard.FormulaQty, Nothing, gtypConnection, False, False, Nothing)
+            typCard.BatchLines = Enumerable.Range(0, dtvParts.Count).Select(Function(i) DBStructure.clsBatchCardLine.Populate_VALLATRO_BatchCardLine(dtvParts, gtypConnection, i)).ToArray
+            Assert.True(DBStructure.clsBatchCard.InsertVALLATRO_BatchCard(typCard, Nothing, gtypConnection, False, False, bMakeThisTheTop:=True))
+
+            Dim dtsCards As DataSet = .GetDataSet("SELECT [ID], [BatchNumber] FROM [VALLATRO_BatchCard] ORDER BY [ID]")
+            Assert.Equal({"B100", "B100-1"}, dtsCards.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r("BatchNumber").ToString))
+            Dim typSub As cls_VALLATRO_BatchCard = DBStructure.clsBatchCard.GetVALLATRO_BatchCard(CLng(dtsCards.Tables(0).Rows(1)("ID")), gtypConnection)
+            Assert.Equal({lBase, lBaseFormula, typCard.ID, typCard.ID}, {typSub.ProductID, typSub.FormulaID, typSub.ParentBatchCardID, typSub.TopMostBatchCardID})
+            Assert.Equal(80D, typSub.FormulaQty)
+
+            Dim sLines As String = "SELECT [ProductID], [StdQuantity] FROM [VALLATRO_BatchCardLine] WHERE [BatchCardID] = @BatchCardID ORDER BY [ID]"
+            Assert.Equal({lBase & "=80", lPigment & "=120"}, .GetDataSet(sLines, "Table", New Hashtable From {{"@BatchCardID", typCard.ID}}).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString & "=" & CDec(r(1)).ToString("0.###")))
+            Assert.Equal({lResin & "=52.8", lSolvent & "=32"}, .GetDataSet(sLines, "Table", New Hashtable From {{"@BatchCardID", typSub.ID}}).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString & "=" & CDec(r(1)).ToString("0.###")))
+        End With
+    End Sub
+
+    <Fact>
+    Public Sub ProductionSchedule_FillsTheLinesDaysWithTheCycle_AndSkipsUnavailableDays()
+        Dim dteStart As Date = New Date(2026, 3, 2)
+        With gtypConnection.dbcConnector
+            ' The parameters the production screens keep: the line, the first stage, the VIN series and the run numbers.
+            Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description]) VALUES ('MFG_PRODUCTION_LINE', 'LINE1', 'Line 1')"))
+            Dim lLine As Long = .Identity
+            Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description], [FlagField1]) VALUES ('MFG_PRODUCTION_STAGE', 'ONLINE', 'On line', 1)"))
+            Dim lStage As Long = .Identity
+            Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [DateField1]) VALUES ('VIN_PREFIX', 'VIN', 'VIN prefix', 100, 0, @From)", New Hashtable From {{"@From", dteStart.AddYears(-1)}}))
+            Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2]) VALUES ('AUTO_NUMBER', 'VIN_NUMBER', 'VIN', 6, 1, 'MFG_ProductionSchedule', 'VIN')"))
+            Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2]) VALUES ('AUTO_NUMBER', 'MFG_RUN_NUMBER', 'Run number', 6, 1, 'MFG_ProductionSchedule', 'RunNumber')"))
+            Dim lVan As Long = AddProduct("VAN", True)
+            Dim lUte As Long = AddProduct("UTE", True)
+
+            ' The line's year and days: two a day, two stages on the line, the third day unavailable.
+            Assert.True(.ExecSQL("INSERT INTO [MFG_ProductionLineYear] ([ProductionLineID], [Name], [StartDate], [EndDate]) VALUES (@Line, '2026', @Start, @End)", New Hashtable From {{"@Line", lLine}, {"@Start", New Date(2026, 1, 1)}, {"@End", New Date(2026, 12, 31)}}))
+            Dim lYear As Long = .Identity
+            Assert.True(.ExecSQL("INSERT INTO [MFG_ProductionLineCalendar] ([ProductionLineYearID], [PeriodStartDate], [PeriodEndDate], [DefaultDailyQty], [DefaultDailyStages]) VALUES (@Year, @Start, @End, 2, 2)", New Hashtable From {{"@Year", lYear}, {"@Start", New Date(2026, 1, 1)}, {"@End", New Date(2026, 12, 31)}}))
+            For iDay As Integer = 0 To 4
+                Assert.True(.ExecSQL("INSERT INTO [MFG_ProductionLineDay] ([ProductionLineYearID], [DayDate], [UnAvailableStatusID], [DefaultDailyQty]) VALUES (@Year, @Day, @Unavailable, @Qty)",
+                                     New Hashtable From {{"@Year", lYear}, {"@Day", dteStart.AddDays(iDay)}, {"@Unavailable", If(iDay = 2, 1, 0)}, {"@Qty", If(iDay = 2, 0, 2)}}))
+            Next
+
+            ' The cycle: three vans, then a ute.
+            Assert.True(.ExecSQL("INSERT INTO [MFG_ProductionLineCycle] ([ProductLineID]) VALUES (@Line)", New Hashtable From {{"@Line", lLine}}))
+            Assert.True(.ExecSQL("INSERT INTO [MFG_ProductionLineCycleLines] ([ProductLineCycleID], [ProductionLineID], [Position], [Qty]) VALUES (@Cycle, @Line, 1, 4)", New Hashtable From {{"@Cycle", .Identity}, {"@Line", lLine}}))
+            Dim lCycleLine As Long = .Identity
+            Assert.True(.ExecSQL("INSERT INTO [MFG_ProductionLineCycleVariant] ([ProductLineCycleLineID], [ProductID], [Position], [Qty]) VALUES (@CycleLine, @Van, 1, 3), (@CycleLine, @Ute, 2, 1)", New Hashtable From {{"@CycleLine", lCycleLine}, {"@Van", lVan}, {"@Ute", lUte}}))
+
+            Assert.True(New DBStructure.clsMFG_ProductionSchedule().Generate_ProductionSchedule(gtypConnection, lLine, dteStart))
+
+            Dim dtsSchedule As DataSet = .GetDataSet("SELECT [ProductID], [OnLineDate], [OnLineSequence], [OffLineDate], [StatusID], [RunNumber], [VIN] FROM [MFG_ProductionSchedule] ORDER BY [ID]")
+            Assert.Equal({lVan & " 2/3 1 3/3", lVan & " 2/3 2 3/3", lVan & " 3/3 1 5/3", lUte & " 3/3 2 5/3"},
+                         dtsSchedule.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r("ProductID").ToString & " " & CDate(r("OnLineDate")).ToString("d/M") & " " & r("OnLineSequence").ToString & " " & CDate(r("OffLineDate")).ToString("d/M")))
+            Assert.Equal({lStage}, dtsSchedule.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) CLng(r("StatusID"))).Distinct)
+            Assert.Equal(1, dtsSchedule.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r("RunNumber").ToString).Distinct.Count)
+            Assert.Equal({"VIN000100", "VIN000101", "VIN000102", "VIN000103"}, dtsSchedule.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r("VIN").ToString))
+        End With
+    End Sub
+
+End Class
