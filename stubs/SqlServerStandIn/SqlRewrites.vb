@@ -501,7 +501,14 @@ Friend Module SqlRewrites
         Dim sTargetAlias As String = sTarget
         Dim bFound As Boolean = False
         Dim lstOthers As New List(Of String)
-        For Each typSource As TableSource In SplitSources(sFrom)
+        Dim lstSources As List(Of TableSource) = SplitSources(sFrom)
+        If lstSources.Count > 1 AndAlso lstSources.Skip(1).All(Function(typJoin) typJoin.JoinWord.StartsWith("LEFT")) Then
+            Dim sFirstName As String = "", sFirstAlias As String = ""
+            SourceNames(lstSources(0).Source, sFirstName, sFirstAlias)
+            If Not sFirstAlias.Equals(sTarget, StringComparison.OrdinalIgnoreCase) Then Return sText
+            Return RewriteUpdateLeftJoin(sFirstName, sFirstAlias, sSets, lstSources, If(iWhere < 0, "", sText.Substring(iWhere)))
+        End If
+        For Each typSource As TableSource In lstSources
             If typSource.JoinWord <> "" AndAlso typSource.JoinWord <> "JOIN" AndAlso typSource.JoinWord <> "INNER JOIN" Then Return sText
             Dim sName As String = "", sAlias As String = ""
             SourceNames(typSource.Source, sName, sAlias)
@@ -532,6 +539,27 @@ Friend Module SqlRewrites
                " SET " & sbSets.ToString() &
                If(lstOthers.Count = 0, "", " FROM " & String.Join(", ", lstOthers)) &
                If(lstConditions.Count = 0, "", " WHERE (" & String.Join(") AND (", lstConditions) & ")")
+    End Function
+
+    ''' <summary>
+    ''' UPDATE t SET a = e FROM t LEFT JOIN x ON c .. WHERE w becomes UPDATE t SET a = (SELECT e FROM
+    ''' (SELECT 1) LEFT JOIN x ON c ..) WHERE w: each row of t gets its value of e, with x's columns
+    ''' NULL where nothing joins, as in SQL Server. t is the first source.
+    ''' </summary>
+    Private Function RewriteUpdateLeftJoin(ByVal sName As String, ByVal sAlias As String, ByVal sSets As String, ByVal lstSources As List(Of TableSource), ByVal sWhere As String) As String
+        Dim sJoins As String = String.Join(" ", lstSources.Skip(1).Select(Function(typSource) typSource.JoinWord & " " & typSource.Source & " ON " & typSource.Condition))
+        Dim sbSets As New StringBuilder
+        Dim iSetStart As Integer = 0
+        Dim iComma As Integer
+        Do
+            iComma = FindTopLevel(sSets, ",", iSetStart)
+            Dim sSet As String = If(iComma < 0, sSets.Substring(iSetStart), sSets.Substring(iSetStart, iComma - iSetStart))
+            Dim iEquals As Integer = sSet.IndexOf("="c)
+            Dim sColumn As String = Regex.Replace(sSet.Substring(0, iEquals), "^\s*(\x02\d+\x02|\w+)\s*\.\s*", " ")
+            sbSets.Append(sColumn & "= (SELECT " & sSet.Substring(iEquals + 1) & " FROM (SELECT 1) AS StandIn_One " & sJoins & ")").Append(If(iComma < 0, "", ","))
+            iSetStart = iComma + 1
+        Loop While iComma >= 0
+        Return "UPDATE " & sName & If(sAlias.Equals(sName, StringComparison.OrdinalIgnoreCase), "", " AS " & sAlias) & " SET " & sbSets.ToString() & " " & sWhere
     End Function
 
     ''' <summary>DELETE t FROM t JOIN .. WHERE w becomes DELETE FROM t WHERE rowid IN (SELECT t.rowid FROM t JOIN .. WHERE w).</summary>

@@ -74,7 +74,7 @@ Public Class ManufacturingJobTests
         Assert.True(gtypConnection.dbcConnector.ExecSQL(DBStructure.clsFormulaLine.GetSQL_Insert_VALLATRO_FormulaLine(typLine, gtypConnection)))
     End Sub
 
-    <Fact(Skip:="Waits for [WMS_ProdWH] (job 25) and for the stand-in to run UPDATE .. FROM .. LEFT JOIN (clsBatchCardProduct.GetSQL_UpdateCompletedQty)")>
+    <Fact>
     Public Sub BatchCard_OfAFormula_MakesTheCardOfItsMadeIngredient_WithScaledLines()
         With gtypConnection.dbcConnector
             Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description]) VALUES ('UNIT_OF_MEASURE', 'KG', 'Kilogram')"))
