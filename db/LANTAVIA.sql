@@ -3040,6 +3040,706 @@ GO
 
 -- Transport: consignments, manifests, freight
 -- @@ job24 tables
+CREATE TABLE [Address] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Address] nvarchar(max) NOT NULL DEFAULT '',
+    [Postcode] nvarchar(255) NOT NULL DEFAULT '',
+    [Suburb] nvarchar(255) NOT NULL DEFAULT '',
+    [StateID] bigint NOT NULL DEFAULT 0,
+    [State] nvarchar(255) NOT NULL DEFAULT '',
+    [CountryID] bigint NOT NULL DEFAULT 0,
+    [AddressHash] nvarchar(255) NOT NULL DEFAULT '',
+    [Latitude] decimal(18,6) NOT NULL DEFAULT 0,
+    [Longitude] decimal(18,6) NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_Consignment] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AssignedToID] bigint NOT NULL DEFAULT 0,
+    [CustomerOrderID] bigint NOT NULL DEFAULT 0,
+    [FreightTypeID] bigint NOT NULL DEFAULT 0,
+    [TailLiftOnPickupFlag] int NOT NULL DEFAULT 0,
+    [SideLoaderOnPickupFlag] int NOT NULL DEFAULT 0,
+    [DestinationArrivedDate] datetime NULL,
+    [DestinationArrivedUserID] bigint NOT NULL DEFAULT 0,
+    [PhysicalStatusID] bigint NOT NULL DEFAULT 0,
+    [DeliveryDepotID] bigint NOT NULL DEFAULT 0,
+    [AutoDelivery] int NOT NULL DEFAULT 0,
+    [PickupDepotID] bigint NOT NULL DEFAULT 0,
+    [ActualDeliveryDate] datetime NULL,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [PreDeliveryCompleted] int NOT NULL DEFAULT 0,
+    [PreDeliveryBookinDate] datetime NULL,
+    [PreDeliveryRejected] int NOT NULL DEFAULT 0,
+    [PODID] bigint NOT NULL DEFAULT 0,
+    [Consignment_Number] nvarchar(255) NOT NULL DEFAULT '',
+    [Consignment_Reference] nvarchar(255) NOT NULL DEFAULT '',
+    [ReceiverManAddress] int NOT NULL DEFAULT 0,
+    [ReceiverID] bigint NOT NULL DEFAULT 0,
+    [SenderAddressID] bigint NOT NULL DEFAULT 0,
+    [SenderAreaID] bigint NOT NULL DEFAULT 0,
+    [ReceiverAddressID] bigint NOT NULL DEFAULT 0,
+    [ReceiverAreaID] bigint NOT NULL DEFAULT 0,
+    [Consignment_Date] datetime NULL,
+    [FinancialStatusID] bigint NOT NULL DEFAULT 0,
+    [InvoiceID] bigint NOT NULL DEFAULT 0,
+    [IsDamaged] int NOT NULL DEFAULT 0,
+    [IsLate] int NOT NULL DEFAULT 0,
+    [IsShort] int NOT NULL DEFAULT 0,
+    [TailLiftOnDeliveryFlag] int NOT NULL DEFAULT 0,
+    [SideLoaderOnDeliveryFlag] int NOT NULL DEFAULT 0,
+    [PickupArrivedDate] datetime NULL,
+    [PickupArrivedUserID] bigint NOT NULL DEFAULT 0,
+    [Instructions] nvarchar(max) NOT NULL DEFAULT '',
+    [StockOrderID] bigint NOT NULL DEFAULT 0,
+    [CustomerReference] nvarchar(255) NOT NULL DEFAULT '',
+    [SenderID] bigint NOT NULL DEFAULT 0,
+    [SenderManAddress] int NOT NULL DEFAULT 0,
+    [SenderName] nvarchar(255) NOT NULL DEFAULT '',
+    [SenderContactName] nvarchar(255) NOT NULL DEFAULT '',
+    [SenderTelephoneNo] nvarchar(255) NOT NULL DEFAULT '',
+    [PickupFlag] int NOT NULL DEFAULT 0,
+    [PickupDate] datetime NULL,
+    [PickupTimeFrom] datetime NULL,
+    [PickupTimeTo] datetime NULL,
+    [ReceiverName] nvarchar(255) NOT NULL DEFAULT '',
+    [ReceiverContactName] nvarchar(255) NOT NULL DEFAULT '',
+    [ReceiverTelephoneNo] nvarchar(255) NOT NULL DEFAULT '',
+    [DeliveryFlag] int NOT NULL DEFAULT 0,
+    [DeliveryDate] datetime NULL,
+    [DeliveryTimeFrom] datetime NULL,
+    [DeliveryTimeTo] datetime NULL,
+    [ActualDeliveryTime] datetime NULL,
+    [SalesmanID] bigint NOT NULL DEFAULT 0,
+    [PrintedFlag] int NOT NULL DEFAULT 0,
+    [PODRequiredFlag] int NOT NULL DEFAULT 0,
+    [TransportModeID] bigint NOT NULL DEFAULT 0,
+    [ChargeZoneID] bigint NOT NULL DEFAULT 0,
+    [DGClassID] bigint NOT NULL DEFAULT 0,
+    [DGSubClassID] bigint NOT NULL DEFAULT 0,
+    [DGUNIDNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [DGShippingDesc] nvarchar(255) NOT NULL DEFAULT '',
+    [DGPAckGroupID] bigint NOT NULL DEFAULT 0,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [SubTotal] decimal(18,6) NOT NULL DEFAULT 0,
+    [OrgSubTotal] decimal(18,6) NOT NULL DEFAULT 0,
+    [OverrideSubTotal] int NOT NULL DEFAULT 0,
+    [ExtraCharges] decimal(18,6) NOT NULL DEFAULT 0,
+    [Tax] decimal(18,6) NOT NULL DEFAULT 0,
+    [Total] decimal(18,6) NOT NULL DEFAULT 0,
+    [Note] nvarchar(max) NOT NULL DEFAULT '',
+    [Forwarding_PreforwarderID] bigint NOT NULL DEFAULT 0,
+    [Forwarding_OnforwarderID] bigint NOT NULL DEFAULT 0,
+    [Forwarding_PreforwardingReference] nvarchar(255) NOT NULL DEFAULT '',
+    [Forwarding_OnforwardingReference] nvarchar(255) NOT NULL DEFAULT '',
+    [PricingDetail] nvarchar(max) NOT NULL DEFAULT '',
+    [InsurerOfGoods] nvarchar(255) NOT NULL DEFAULT '',
+    [InsuredValue] decimal(18,6) NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [DateEntered] datetime NULL,
+    [AutoPickup] int NOT NULL DEFAULT 0,
+    [CubicWeight] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargeWeight] decimal(18,6) NOT NULL DEFAULT 0,
+    [CubicOnForwardWeight] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargeOnForwardWeight] decimal(18,6) NOT NULL DEFAULT 0,
+    [CustomerManAddress] int NOT NULL DEFAULT 0,
+    [CustomerAddress] nvarchar(max) NOT NULL DEFAULT '',
+    [CustomerContactName] nvarchar(255) NOT NULL DEFAULT '',
+    [CustomerName] nvarchar(255) NOT NULL DEFAULT '',
+    [CNQuoteID] bigint NOT NULL DEFAULT 0,
+    [ConsignImported] int NOT NULL DEFAULT 0,
+    [WebUserID] bigint NOT NULL DEFAULT 0,
+    [ContainerID] bigint NOT NULL DEFAULT 0,
+    [SealNo] nvarchar(255) NOT NULL DEFAULT '',
+    [PrintDate] datetime NULL,
+    [PrintCount] int NOT NULL DEFAULT 0,
+    [ExtraChargeCalcDescription] nvarchar(max) NOT NULL DEFAULT '',
+    [ExtraChargesPricedOK] int NOT NULL DEFAULT 0,
+    [ConsignmentCalcDescription] nvarchar(max) NOT NULL DEFAULT '',
+    [PricedOK] int NOT NULL DEFAULT 0,
+    [BookInFlag] int NOT NULL DEFAULT 0,
+    [ZeroCostConsignment] int NOT NULL DEFAULT 0,
+    [IsConsolidatedChild] int NOT NULL DEFAULT 0,
+    [IsConsolidatedParent] int NOT NULL DEFAULT 0,
+    [ConsolidatedParentID] bigint NOT NULL DEFAULT 0,
+    [CategoryID] bigint NOT NULL DEFAULT 0,
+    [ReturnRequestID] bigint NOT NULL DEFAULT 0,
+    [SubcontractorID] bigint NOT NULL DEFAULT 0,
+    [IsSpecialRequirements] int NOT NULL DEFAULT 0,
+    [Job_Reference] nvarchar(255) NOT NULL DEFAULT '',
+    [ChargeTypeID] bigint NOT NULL DEFAULT 0,
+    [EDIResponseRequired] int NOT NULL DEFAULT 0,
+    [TransitDays] decimal(18,6) NOT NULL DEFAULT 0,
+    [IsOversizeLoad] int NOT NULL DEFAULT 0,
+    [IsHandUnload] int NOT NULL DEFAULT 0,
+    [IsTailLift] int NOT NULL DEFAULT 0,
+    [IsPhoneCall] int NOT NULL DEFAULT 0,
+    [IsChepTransfer] int NOT NULL DEFAULT 0,
+    [IsTimeslot] int NOT NULL DEFAULT 0,
+    [IsPickupBooking] int NOT NULL DEFAULT 0,
+    [LoadInterfaced] int NOT NULL DEFAULT 0,
+    [LoadInterfacedDate] datetime NULL,
+    [PalletPickUpForConsignmentID] bigint NOT NULL DEFAULT 0,
+    [RequiresPreDelivery] int NOT NULL DEFAULT 0,
+    [DirectDeliveryFlag] int NOT NULL DEFAULT 0,
+    [TotalCost] decimal(18,6) NOT NULL DEFAULT 0,
+    [ConsignmentPickupOptionID] bigint NOT NULL DEFAULT 0,
+    [ActualPickupDate] datetime NULL,
+    [TotalWeight] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalItems] int NOT NULL DEFAULT 0,
+    [TotalCostWeight] decimal(18,6) NOT NULL DEFAULT 0,
+    [ContainerPickupSenderID] bigint NOT NULL DEFAULT 0,
+    [ContainerPickupDirectFlag] int NOT NULL DEFAULT 0,
+    [ContainerDropOffReceiverID] bigint NOT NULL DEFAULT 0,
+    [ContainerDropOffDirectFlag] int NOT NULL DEFAULT 0,
+    [SenderResidentialFlag] int NOT NULL DEFAULT 0,
+    [ReceiverResidentialFlag] int NOT NULL DEFAULT 0,
+    [RevenueIncompleteFlag] int NOT NULL DEFAULT 0,
+    [RevenueManuallyAdjusted] int NOT NULL DEFAULT 0,
+    [ExternalNo] nvarchar(255) NOT NULL DEFAULT '',
+    [ExternalID] nvarchar(255) NOT NULL DEFAULT '',
+    [CarrierLabelFileName] nvarchar(255) NOT NULL DEFAULT '',
+    [SendInstructions] nvarchar(max) NOT NULL DEFAULT '',
+    [RecvInstructions] nvarchar(max) NOT NULL DEFAULT '',
+    [ConsolidatedPricingFlag] int NOT NULL DEFAULT 0,
+    [DimensionsExceededFlag] int NOT NULL DEFAULT 0,
+    [LastViewed] datetime NULL,
+    [LastViewedByID] bigint NOT NULL DEFAULT 0,
+    [NotSplitFlag] int NOT NULL DEFAULT 0,
+    [PickupScheduledTime] datetime NULL,
+    [DeliveryScheduledTime] datetime NULL,
+    [TimedJobPickupTime] datetime NULL,
+    [TimedJobDeliveryTime] datetime NULL,
+    [UsingActualDimensionsFlag] int NOT NULL DEFAULT 0,
+    [AlwaysUseActualDimensionsFlag] int NOT NULL DEFAULT 0,
+    [AlwaysUseDeclaredDimensionsFlag] int NOT NULL DEFAULT 0,
+    [MultiLoadFlag] int NOT NULL DEFAULT 0,
+    [MultiLoadParentConsignmentID] bigint NOT NULL DEFAULT 0,
+    [CustomerPickupFlag] int NOT NULL DEFAULT 0,
+    [CustomerDropOffFlag] int NOT NULL DEFAULT 0,
+    [LabelImageFilename] nvarchar(255) NOT NULL DEFAULT '',
+    [ExternalCommodityID] bigint NOT NULL DEFAULT 0,
+    [BookingReference] nvarchar(255) NOT NULL DEFAULT '',
+    [HasExceptionsFlag] int NOT NULL DEFAULT 0,
+    [PickupAttempts] int NOT NULL DEFAULT 0,
+    [PODImageFilename] nvarchar(255) NOT NULL DEFAULT '',
+    [LabelPrintCount] int NOT NULL DEFAULT 0,
+    [DestinationDeliveredDate] datetime NULL
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [Weight] decimal(18,6) NOT NULL DEFAULT 0,
+    [Cubic] decimal(18,6) NOT NULL DEFAULT 0,
+    [Items] decimal(18,6) NOT NULL DEFAULT 0,
+    [Pallets] decimal(18,6) NOT NULL DEFAULT 0,
+    [PalletSpaces] decimal(18,6) NOT NULL DEFAULT 0,
+    [Height] decimal(18,6) NOT NULL DEFAULT 0,
+    [Width] decimal(18,6) NOT NULL DEFAULT 0,
+    [Length] decimal(18,6) NOT NULL DEFAULT 0,
+    [HeightVariesFlag] int NOT NULL DEFAULT 0,
+    [WidthVariesFlag] int NOT NULL DEFAULT 0,
+    [LengthVariesFlag] int NOT NULL DEFAULT 0,
+    [Reference] nvarchar(255) NOT NULL DEFAULT '',
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [CommodityID] bigint NOT NULL DEFAULT 0,
+    [DeclaredItems] decimal(18,6) NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [PalletTypeID] bigint NOT NULL DEFAULT 0,
+    [Density] decimal(18,6) NOT NULL DEFAULT 0,
+    [CubicWeight] decimal(18,6) NOT NULL DEFAULT 0,
+    [LineNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [QtItems] decimal(18,6) NOT NULL DEFAULT 0,
+    [QtPallets] decimal(18,6) NOT NULL DEFAULT 0,
+    [QtPalletTypeID] bigint NOT NULL DEFAULT 0,
+    [QtPalletSpaces] decimal(18,6) NOT NULL DEFAULT 0,
+    [QtWeight] decimal(18,6) NOT NULL DEFAULT 0,
+    [QtWidth] decimal(18,6) NOT NULL DEFAULT 0,
+    [QtLength] decimal(18,6) NOT NULL DEFAULT 0,
+    [QtHeight] decimal(18,6) NOT NULL DEFAULT 0,
+    [QtCubic] decimal(18,6) NOT NULL DEFAULT 0,
+    [QtDensity] decimal(18,6) NOT NULL DEFAULT 0,
+    [Comment] nvarchar(255) NOT NULL DEFAULT '',
+    [DeclaredPallets] decimal(18,6) NOT NULL DEFAULT 0,
+    [DeclaredWeight] decimal(18,6) NOT NULL DEFAULT 0,
+    [DeclaredWidth] decimal(18,6) NOT NULL DEFAULT 0,
+    [DeclaredLength] decimal(18,6) NOT NULL DEFAULT 0,
+    [DeclaredHeight] decimal(18,6) NOT NULL DEFAULT 0,
+    [DeclaredCubic] decimal(18,6) NOT NULL DEFAULT 0,
+    [StartAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [EndAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [NetAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargeQuantity] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargingMethodID] bigint NOT NULL DEFAULT 0,
+    [ChargeRate] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargeFixedAmt] decimal(18,6) NOT NULL DEFAULT 0,
+    [MinChargeAmt] decimal(18,6) NOT NULL DEFAULT 0,
+    [TaxID] bigint NOT NULL DEFAULT 0,
+    [LineTax] decimal(18,6) NOT NULL DEFAULT 0,
+    [LineTotal] decimal(18,6) NOT NULL DEFAULT 0,
+    [DGWeightValue] decimal(18,6) NOT NULL DEFAULT 0,
+    [DGClassID] bigint NOT NULL DEFAULT 0,
+    [DGSubClassID] bigint NOT NULL DEFAULT 0,
+    [DGWeightType] nvarchar(255) NOT NULL DEFAULT '',
+    [DGUNIDNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [DGShippingDesc] nvarchar(255) NOT NULL DEFAULT '',
+    [DGPackGroupID] bigint NOT NULL DEFAULT 0,
+    [DGPackTypeDesc] nvarchar(255) NOT NULL DEFAULT '',
+    [DGNumberOfPacks] int NOT NULL DEFAULT 0,
+    [DGQty] decimal(18,6) NOT NULL DEFAULT 0,
+    [DG_UOMID] bigint NOT NULL DEFAULT 0,
+    [FreightTypeID] bigint NOT NULL DEFAULT 0,
+    [DGFreightFlag] int NOT NULL DEFAULT 0,
+    [PricedOK] int NOT NULL DEFAULT 0,
+    [CommodityDetailDesc] nvarchar(max) NOT NULL DEFAULT '',
+    [CalcDescription] nvarchar(max) NOT NULL DEFAULT '',
+    [ConsignmentChildID] bigint NOT NULL DEFAULT 0,
+    [ProdAltUOMID] bigint NOT NULL DEFAULT 0,
+    [UOMID] bigint NOT NULL DEFAULT 0,
+    [CustomerOrderLineID] bigint NOT NULL DEFAULT 0,
+    [StockOrderLineID] bigint NOT NULL DEFAULT 0,
+    [UnitQty] decimal(18,6) NOT NULL DEFAULT 0,
+    [Notes] nvarchar(255) NOT NULL DEFAULT '',
+    [PackageTypeID] bigint NOT NULL DEFAULT 0,
+    [CostWeight] decimal(18,6) NOT NULL DEFAULT 0,
+    [ManualPrice] decimal(18,6) NOT NULL DEFAULT 0,
+    [UseManualPrice] int NOT NULL DEFAULT 0,
+    [CalculatedUsingActuals] int NOT NULL DEFAULT 0,
+    [ParentConsignmentLineID] bigint NOT NULL DEFAULT 0,
+    [LimitedDGQuantityFlag] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentExtraCharges] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ChargeID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [Priority] int NOT NULL DEFAULT 0,
+    [Quantity] decimal(18,6) NOT NULL DEFAULT 0,
+    [FixedAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [Rate] decimal(18,6) NOT NULL DEFAULT 0,
+    [TaxID] bigint NOT NULL DEFAULT 0,
+    [TaxAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [Total] decimal(18,6) NOT NULL DEFAULT 0,
+    [Comment] nvarchar(255) NOT NULL DEFAULT '',
+    [Override] int NOT NULL DEFAULT 0,
+    [GLAccountID] bigint NOT NULL DEFAULT 0,
+    [AutoPopulated] int NOT NULL DEFAULT 0,
+    [AutoPopulatedByContext] int NOT NULL DEFAULT 0,
+    [AutoPopulatedLinkID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentContainerID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentCost] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [QuoteID] bigint NOT NULL DEFAULT 0,
+    [OnforwardCost] decimal(18,6) NOT NULL DEFAULT 0,
+    [OverrideOnforwardCost] int NOT NULL DEFAULT 0,
+    [PreForwardCost] decimal(18,6) NOT NULL DEFAULT 0,
+    [OverridePreforwardCost] int NOT NULL DEFAULT 0,
+    [ShippingCost] decimal(18,6) NOT NULL DEFAULT 0,
+    [SubContractorCost] decimal(18,6) NOT NULL DEFAULT 0,
+    [LinehaulCost] decimal(18,6) NOT NULL DEFAULT 0,
+    [LocalCost] decimal(18,6) NOT NULL DEFAULT 0,
+    [ExtraCost] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalCost] decimal(18,6) NOT NULL DEFAULT 0,
+    [Forwarding_OnforwarderID] bigint NOT NULL DEFAULT 0,
+    [Forwarding_OnforwardingReference] nvarchar(255) NOT NULL DEFAULT '',
+    [ImportOnForwardCost] decimal(18,6) NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_CNItemLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentLineID] bigint NOT NULL DEFAULT 0,
+    [CustomerOrderLineID] bigint NOT NULL DEFAULT 0,
+    [LabelVerified] int NOT NULL DEFAULT 0,
+    [Barcode] nvarchar(255) NOT NULL DEFAULT '',
+    [PODID] bigint NOT NULL DEFAULT 0,
+    [Weight] decimal(18,6) NOT NULL DEFAULT 0,
+    [Cubic] decimal(18,6) NOT NULL DEFAULT 0,
+    [Items] decimal(18,6) NOT NULL DEFAULT 0,
+    [Pallets] decimal(18,6) NOT NULL DEFAULT 0,
+    [PalletSpaces] decimal(18,6) NOT NULL DEFAULT 0,
+    [DGWeightValue] decimal(18,6) NOT NULL DEFAULT 0,
+    [ItemNo] int NOT NULL DEFAULT 0,
+    [Length] decimal(18,6) NOT NULL DEFAULT 0,
+    [Width] decimal(18,6) NOT NULL DEFAULT 0,
+    [Height] decimal(18,6) NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [BarcodeImage] varbinary(max) NULL,
+    [Barcode2D] nvarchar(255) NOT NULL DEFAULT '',
+    [ArticleNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [SerialBatch] nvarchar(255) NOT NULL DEFAULT '',
+    [StockOrderLineID] bigint NOT NULL DEFAULT 0,
+    [ChildCNItemLineID] bigint NOT NULL DEFAULT 0,
+    [LastScanDate] datetime NULL
+)
+GO
+
+CREATE TABLE [MELNEREX_Form] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [MELNEREXBuilderID] bigint NOT NULL DEFAULT 0,
+    [MELNEREXReportID] bigint NOT NULL DEFAULT 0,
+    [Name] nvarchar(255) NOT NULL DEFAULT '',
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [Code] nvarchar(255) NOT NULL DEFAULT '',
+    [ReportLayout] varbinary(max) NULL,
+    [TypeID] bigint NOT NULL DEFAULT 0,
+    [DataSourceTypeID] bigint NOT NULL DEFAULT 0,
+    [DataSourceName] nvarchar(255) NOT NULL DEFAULT '',
+    [IsModified] int NOT NULL DEFAULT 0,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [UpdatedByID] bigint NOT NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [DateUpdated] datetime NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [ReportItemID] bigint NOT NULL DEFAULT 0,
+    [DesignFilterString] nvarchar(max) NULL,
+    [DesignPreviewRows] int NOT NULL DEFAULT 0,
+    [NextFormID] bigint NOT NULL DEFAULT 0,
+    [ModuleID] bigint NOT NULL DEFAULT 0,
+    [AlwaysPrintNextForm] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_CNItemDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentLineID] bigint NOT NULL DEFAULT 0,
+    [ItemNo] int NOT NULL DEFAULT 0,
+    [ItemType] int NOT NULL DEFAULT 0,
+    [BarCode] nvarchar(255) NOT NULL DEFAULT '',
+    [Scanned] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentPlanning] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [LocationReferenceID] bigint NOT NULL DEFAULT 0,
+    [OutProposedFlag] int NOT NULL DEFAULT 0,
+    [LocationReferenceTypeID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [CNItemLineID] bigint NOT NULL DEFAULT 0,
+    [InActualFlag] int NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [TransportPackageID] bigint NOT NULL DEFAULT 0,
+    [OutActualFlag] int NOT NULL DEFAULT 0,
+    [LastMovementDate] datetime NULL,
+    [InProposedFlag] int NOT NULL DEFAULT 0,
+    [ActualArrivalTime] datetime NULL
+)
+GO
+
+CREATE TABLE [TMS_ManifestLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [LineStatusID] bigint NOT NULL DEFAULT 0,
+    [CNItemLineID] bigint NOT NULL DEFAULT 0,
+    [ManifestType] int NOT NULL DEFAULT 0,
+    [OrderPosition] int NOT NULL DEFAULT 0,
+    [TransportPackageID] bigint NOT NULL DEFAULT 0,
+    [LastMovementDate] datetime NULL,
+    [ManifestActivityID] bigint NOT NULL DEFAULT 0,
+    [LocalManifestCalculationMethodID] bigint NOT NULL DEFAULT 0,
+    [GPSStatusID] bigint NOT NULL DEFAULT 0,
+    [ManifestFleetID] bigint NOT NULL DEFAULT 0,
+    [ActualArrivalTime] datetime NULL,
+    [PrevPlanningID] bigint NOT NULL DEFAULT 0,
+    [NextPlanningID] bigint NOT NULL DEFAULT 0,
+    [ScannedOntoManifestFlag] int NOT NULL DEFAULT 0,
+    [ScannedIntoDepotFlag] int NOT NULL DEFAULT 0,
+    [DestinationDepotID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentLineDG] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DGClassID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentLineID] bigint NOT NULL DEFAULT 0,
+    [LimitedDGQuantityFlag] int NOT NULL DEFAULT 0,
+    [DGUNIDNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [DGWeight] decimal(18,6) NOT NULL DEFAULT 0,
+    [SubsidiaryDGClassID] bigint NOT NULL DEFAULT 0,
+    [DGShippingDesc] nvarchar(255) NOT NULL DEFAULT '',
+    [DGPackGroupID] bigint NOT NULL DEFAULT 0,
+    [Weight] decimal(18,6) NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ManifestContainer] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [ContainerID] bigint NOT NULL DEFAULT 0,
+    [ContainerNo] nvarchar(255) NOT NULL DEFAULT '',
+    [SealNo] nvarchar(255) NOT NULL DEFAULT '',
+    [DeHire] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [TMS_ManifestExtraCost] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [ChargeID] bigint NOT NULL DEFAULT 0,
+    [UOMID] bigint NOT NULL DEFAULT 0,
+    [Quantity] decimal(18,6) NOT NULL DEFAULT 0,
+    [Rate] decimal(18,6) NOT NULL DEFAULT 0,
+    [Total] decimal(18,6) NOT NULL DEFAULT 0,
+    [Override] int NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [TMS_ManifestFleet] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [FleetID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ManifestDriver] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [DriverID] bigint NOT NULL DEFAULT 0,
+    [MainDriver] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ManifestDeliveryRun] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [DeliveryRunID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ManifestDepot] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [DepotID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_Manifest] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [CarrierInvoiceRef] nvarchar(255) NOT NULL DEFAULT '',
+    [CarrierInvoiceID] bigint NOT NULL DEFAULT 0,
+    [ManifestNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [DateEntered] datetime NULL,
+    [CarrierCost] decimal(18,6) NOT NULL DEFAULT 0,
+    [FromDepotID] bigint NOT NULL DEFAULT 0,
+    [ToDepotID] bigint NOT NULL DEFAULT 0,
+    [RouteCodeID] bigint NOT NULL DEFAULT 0,
+    [FleetID] bigint NOT NULL DEFAULT 0,
+    [LabelsVerifiedFlag] int NOT NULL DEFAULT 0,
+    [EstStartDateTime] datetime NULL,
+    [EstFinishDateTime] datetime NULL,
+    [ActStartDateTime] datetime NULL,
+    [ActFinishDateTime] datetime NULL,
+    [StartOdometer] int NOT NULL DEFAULT 0,
+    [FinishOdometer] int NOT NULL DEFAULT 0,
+    [VehicleTypeID] bigint NOT NULL DEFAULT 0,
+    [LoadTypeID] bigint NOT NULL DEFAULT 0,
+    [LoadedBy] nvarchar(255) NOT NULL DEFAULT '',
+    [SealNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [DriverID] bigint NOT NULL DEFAULT 0,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [TruckID] bigint NOT NULL DEFAULT 0,
+    [SubcontractorID] bigint NOT NULL DEFAULT 0,
+    [SubcontractorRegNo] nvarchar(255) NOT NULL DEFAULT '',
+    [SubcontractorInvoiceRef] nvarchar(255) NOT NULL DEFAULT '',
+    [SubcontractorCost] decimal(18,6) NOT NULL DEFAULT 0,
+    [CarrierID] bigint NOT NULL DEFAULT 0,
+    [Vessel] nvarchar(255) NOT NULL DEFAULT '',
+    [Note] nvarchar(max) NOT NULL DEFAULT '',
+    [ManifestKilometres] decimal(18,6) NOT NULL DEFAULT 0,
+    [ManifestHours] decimal(18,6) NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [FromLocationType] int NOT NULL DEFAULT 0,
+    [ToLocationType] int NOT NULL DEFAULT 0,
+    [FinancialStatusID] bigint NOT NULL DEFAULT 0,
+    [OverrideCarrierCost] int NOT NULL DEFAULT 0,
+    [OverrideSubCost] int NOT NULL DEFAULT 0,
+    [TotalCosts] decimal(18,6) NOT NULL DEFAULT 0,
+    [IsParent] int NOT NULL DEFAULT 0,
+    [ParentID] bigint NOT NULL DEFAULT 0,
+    [DeliveryRunID] bigint NOT NULL DEFAULT 0,
+    [BulkSlipPrintNeededFlag] int NOT NULL DEFAULT 0,
+    [ChargedHours] decimal(18,6) NOT NULL DEFAULT 0,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [UpdatedByID] bigint NOT NULL DEFAULT 0,
+    [IsDriverToldStartTime] int NOT NULL DEFAULT 0,
+    [PrintedFlag] int NOT NULL DEFAULT 0,
+    [PrintCount] int NOT NULL DEFAULT 0,
+    [SentToCarrierFlag] int NOT NULL DEFAULT 0,
+    [ExternalReference] nvarchar(255) NOT NULL DEFAULT '',
+    [TotalRevenue] decimal(18,6) NOT NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [ExportedToFleetManager] int NOT NULL DEFAULT 0,
+    [CreditorInvoiceID] bigint NOT NULL DEFAULT 0,
+    [ScanIntoDepotCompleteFlag] int NOT NULL DEFAULT 0,
+    [InvoicedTotal] decimal(18,6) NOT NULL DEFAULT 0,
+    [FullyInvoicedFlag] int NOT NULL DEFAULT 0,
+    [SPAEmailedFlag] int NOT NULL DEFAULT 0,
+    [AltToDepotID] bigint NOT NULL DEFAULT 0,
+    [LastActivity] datetime NULL,
+    [PDAUserCount] int NOT NULL DEFAULT 0,
+    [UserDef1] nvarchar(255) NOT NULL DEFAULT '',
+    [UserDef2] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [Fleet] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [FleetStatusID] bigint NOT NULL DEFAULT 0,
+    [FleetNo] nvarchar(255) NOT NULL DEFAULT '',
+    [VehicleTypeID] bigint NOT NULL DEFAULT 0,
+    [VehicleMakeID] bigint NOT NULL DEFAULT 0,
+    [VehicleModelID] bigint NOT NULL DEFAULT 0,
+    [RegistrationNo] nvarchar(255) NOT NULL DEFAULT '',
+    [RegisteredStateID] bigint NOT NULL DEFAULT 0,
+    [InServiceDate] datetime NULL,
+    [OutServiceDate] datetime NULL,
+    [YearFirstRegistered] int NOT NULL DEFAULT 0,
+    [GCM] int NOT NULL DEFAULT 0,
+    [GVM] int NOT NULL DEFAULT 0,
+    [YearManufacture] int NOT NULL DEFAULT 0,
+    [Tare] int NOT NULL DEFAULT 0,
+    [FuelTypeID] bigint NOT NULL DEFAULT 0,
+    [AccessoryEquipment] nvarchar(255) NOT NULL DEFAULT '',
+    [PalletCapacity] int NOT NULL DEFAULT 0,
+    [LastOdometerReading] datetime NULL,
+    [OdometerIndicated] bigint NOT NULL DEFAULT 0,
+    [OdometerActual] bigint NOT NULL DEFAULT 0,
+    [OdometerReadingTypeID] bigint NOT NULL DEFAULT 0,
+    [AverageKM] int NOT NULL DEFAULT 0,
+    [OwningBranchID] bigint NOT NULL DEFAULT 0,
+    [OperatingBranchID] bigint NOT NULL DEFAULT 0,
+    [FuelCapacity] int NOT NULL DEFAULT 0,
+    [ChassisNo] nvarchar(255) NOT NULL DEFAULT '',
+    [BodySizeInternalLength] decimal(18,6) NOT NULL DEFAULT 0,
+    [BodySizeInternaHeight] decimal(18,6) NOT NULL DEFAULT 0,
+    [BodySizeInternaWidth] decimal(18,6) NOT NULL DEFAULT 0,
+    [CubicCapacity] decimal(18,6) NOT NULL DEFAULT 0,
+    [WeightCapacity] decimal(18,6) NOT NULL DEFAULT 0,
+    [LitreCapacity] decimal(18,6) NOT NULL DEFAULT 0,
+    [EngineMakeID] bigint NOT NULL DEFAULT 0,
+    [EngineNoOnBlock] nvarchar(255) NOT NULL DEFAULT '',
+    [EngineModelSeries] nvarchar(255) NOT NULL DEFAULT '',
+    [HorsePower] int NOT NULL DEFAULT 0,
+    [OpeningIndicatedOdometer] bigint NOT NULL DEFAULT 0,
+    [OpeningActualOdometer] bigint NOT NULL DEFAULT 0,
+    [PurchaseDate] datetime NULL,
+    [PurchasePrice] decimal(18,6) NOT NULL DEFAULT 0,
+    [GL_Location] bigint NOT NULL DEFAULT 0,
+    [GL_CostCentreID] bigint NOT NULL DEFAULT 0,
+    [GL_AccountID] bigint NOT NULL DEFAULT 0,
+    [RegistrationDueDate] datetime NULL,
+    [TankLicenceNo] nvarchar(255) NOT NULL DEFAULT '',
+    [TankLicenceDueDate] datetime NULL,
+    [SaleDate] datetime NULL,
+    [SalePrice] decimal(18,6) NOT NULL DEFAULT 0,
+    [InsuranceDueDate] datetime NULL,
+    [InsuranceCompanyID] bigint NOT NULL DEFAULT 0,
+    [InsuranceValue] decimal(18,6) NOT NULL DEFAULT 0,
+    [PolicyNo] nvarchar(255) NOT NULL DEFAULT '',
+    [OwnerTypeID] bigint NOT NULL DEFAULT 0,
+    [OwnerID] bigint NOT NULL DEFAULT 0,
+    [OperatingDepotID] bigint NOT NULL DEFAULT 0,
+    [LicenseTypeRequiredID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [UpdatedByID] bigint NOT NULL DEFAULT 0,
+    [CreatedDate] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [CommodityID] bigint NOT NULL DEFAULT 0,
+    [UserDef1ID] bigint NOT NULL DEFAULT 0,
+    [UserDef2ID] bigint NOT NULL DEFAULT 0,
+    [UserDef3ID] bigint NOT NULL DEFAULT 0,
+    [AverageKMLitre] decimal(18,6) NOT NULL DEFAULT 0,
+    [SleeperEquiped] int NOT NULL DEFAULT 0,
+    [FleetGroupID] bigint NOT NULL DEFAULT 0,
+    [FleetVehicleNo] bigint NOT NULL DEFAULT 0,
+    [SalesAreaID] bigint NOT NULL DEFAULT 0,
+    [GPSUnit] nvarchar(255) NOT NULL DEFAULT '',
+    [GPSSystemID] bigint NOT NULL DEFAULT 0,
+    [NHVRAccreditationFlag] int NOT NULL DEFAULT 0,
+    [LabelNo] nvarchar(255) NOT NULL DEFAULT '',
+    [CertOfFitnessDate] datetime NULL,
+    [MaintenanceFlag] int NOT NULL DEFAULT 0,
+    [MaintenanceEntryDate] datetime NULL,
+    [MaintenanceExitDate] datetime NULL,
+    [MassFlag] int NOT NULL DEFAULT 0,
+    [MassEntryDate] datetime NULL,
+    [MassExitDate] datetime NULL,
+    [ServiceDueDate] datetime NULL,
+    [HydrostaticTestingDueDate] datetime NULL,
+    [VentValveTestingDueDate] datetime NULL,
+    [CustomerFleet] int NOT NULL DEFAULT 0,
+    [ExternalVehicleID] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [Fleet_ML] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [FleetID] bigint NOT NULL DEFAULT 0,
+    [LanguageID] bigint NOT NULL DEFAULT 0,
+    [FleetNo] nvarchar(255) NOT NULL DEFAULT '',
+    [AccessoryEquipment] nvarchar(255) NOT NULL DEFAULT '',
+    [EngineModelSeries] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+-- Number series of consignments and manifests (clsCommonFunctions.GenerateNumber: NumField1 the
+-- length, NumField2 the first number, TextField1/TextField2 the table and column, TextField3 the prefix).
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES ('AUTO_NUMBER', 'CONSIGNMENT', 'Consignment number', 8, 1, 'TMS_Consignment', 'Consignment_Number', 'CN')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES ('AUTO_NUMBER', 'MANIFEST', 'Manifest number', 6, 1, 'TMS_Manifest', 'ManifestNumber', '')
+
+-- The transport status lists (clsParamVar finds each by its enum value in NumField1):
+-- TRACKING_LOCATION e_LocationReferenceType, TRACKING_STATUS e_TrackingStatus,
+-- MANIFEST_STATUS e_ManifestStatus, CONSIGN_OPER_STATUS eConsignOperStatus.
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRACKING_LOCATION', 'PICKUP', 'Pickup', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRACKING_LOCATION', 'DEST', 'Destination', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRACKING_LOCATION', 'DEPOT', 'Depot', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRACKING_LOCATION', 'MANIFEST', 'Manifest', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRACKING_LOCATION', 'ONFWD', 'On-forwarding', 5)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRACKING_STATUS', 'PICKUP', 'Pickup', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRACKING_STATUS', 'PROPOSED', 'Proposed', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRACKING_STATUS', 'READY', 'Ready', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRACKING_STATUS', 'NOTIFIED', 'Notified', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRACKING_STATUS', 'ACTIVE', 'Active', 5)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRACKING_STATUS', 'DELIVERED', 'Delivered', 6)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRACKING_STATUS', 'COMPLETED', 'Completed', 7)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRACKING_STATUS', 'CONFIRMED', 'Confirmed', 8)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRACKING_STATUS', 'POD_REQ', 'POD required', 9)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRACKING_STATUS', 'NOT_DELIV', 'Not delivered', 10)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRACKING_STATUS', 'SCHEDULED', 'Scheduled', 11)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRACKING_STATUS', 'UNABLE_PU', 'Unable to pick up', 12)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRACKING_STATUS', 'RETURNING', 'Returning', 13)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRACKING_STATUS', 'PICKED_UP', 'Picked up', 14)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRACKING_STATUS', 'PU_IN_PROG', 'Pickup in progress', 15)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRACKING_STATUS', 'AT_DEPOT', 'At depot', 49)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MANIFEST_STATUS', 'CANCELLED', 'Cancelled', -1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MANIFEST_STATUS', 'NEW', 'New', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MANIFEST_STATUS', 'IN_TRANSIT', 'In transit', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MANIFEST_STATUS', 'ARRIVED', 'Arrived', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MANIFEST_STATUS', 'COMPLETED', 'Completed', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CONSIGN_OPER_STATUS', 'CANCELLED', 'Cancelled', -1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CONSIGN_OPER_STATUS', 'BOOKED', 'Booked', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CONSIGN_OPER_STATUS', 'SCHEDULED', 'Scheduled', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CONSIGN_OPER_STATUS', 'CONFIRMED', 'Confirmed', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CONSIGN_OPER_STATUS', 'MANIFESTED', 'Manifested', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CONSIGN_OPER_STATUS', 'ARRIVED', 'Arrived', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CONSIGN_OPER_STATUS', 'DELIVERED', 'Delivered', 5)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CONSIGN_OPER_STATUS', 'POD', 'POD', 6)
+GO
 
 
 -- Warehouse: stock, bins, orders

@@ -32,16 +32,16 @@ Public Class clsTrackingParams
             _PickedUpStatusID = GetStatusID(typConnectionVars, e_TrackingStatus.PickedUp)
             _PickupInProgressStatusID = GetStatusID(typConnectionVars, e_TrackingStatus.PickupInProgress)
 
-            _PickupLocationID = clsParamVar.GetID(typConnectionVars, "TRACKING_LOCATION", e_LocationReferenceType.Pickup, ReturnTypes.ID, False)
-            _DestinationLocationID = clsParamVar.GetID(typConnectionVars, "TRACKING_LOCATION", e_LocationReferenceType.Destination, ReturnTypes.ID, False)
-            _DepotLocationID = clsParamVar.GetID(typConnectionVars, "TRACKING_LOCATION", e_LocationReferenceType.Warehouse_Depot, ReturnTypes.ID, False)
+            _PickupLocationID = clsParamVar.GetID(typConnectionVars, "TRACKING_LOCATION", e_LocationReferenceType.Pickup, ReturnTypes.NumField1, False)
+            _DestinationLocationID = clsParamVar.GetID(typConnectionVars, "TRACKING_LOCATION", e_LocationReferenceType.Destination, ReturnTypes.NumField1, False)
+            _DepotLocationID = clsParamVar.GetID(typConnectionVars, "TRACKING_LOCATION", e_LocationReferenceType.Warehouse_Depot, ReturnTypes.NumField1, False)
         Catch ex As Exception
             typConnectionVars.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
     End Sub
 
     Private Shared Function GetStatusID(ByVal typConnectionVars As IConnectionVars, ByVal eStatus As e_TrackingStatus) As Long
-        Return clsParamVar.GetID(typConnectionVars, "TRACKING_STATUS", eStatus, ReturnTypes.ID, False)
+        Return clsParamVar.GetID(typConnectionVars, "TRACKING_STATUS", eStatus, ReturnTypes.NumField1, False)
     End Function
 
 End Class
