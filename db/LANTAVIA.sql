@@ -3697,6 +3697,94 @@ CREATE TABLE [Fleet_ML] (
 )
 GO
 
+CREATE TABLE [TMS_ConsignmentContainer] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PickupDirectFlag] int NOT NULL DEFAULT 0,
+    [DropOffDirectFlag] int NOT NULL DEFAULT 0,
+    [ReturnOffsiteTypeID] bigint NOT NULL DEFAULT 0,
+    [CNItemLineID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ContainerID] bigint NOT NULL DEFAULT 0,
+    [PickupOffsiteTypeID] bigint NOT NULL DEFAULT 0,
+    [DehireDueDate] datetime NULL,
+    [DirectDeliveryFlag] int NOT NULL DEFAULT 0,
+    [PickupSenderID] bigint NOT NULL DEFAULT 0,
+    [DropOffReceiverID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentFleet] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [FleetID] bigint NOT NULL DEFAULT 0,
+    [CNItemLineID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentRevenue] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [LineTypeID] bigint NOT NULL DEFAULT 0,
+    [DepotID] bigint NOT NULL DEFAULT 0,
+    [RevenueClassificationID] bigint NOT NULL DEFAULT 0,
+    [Amount] decimal(18,6) NOT NULL DEFAULT 0,
+    [RevenueDate] datetime NULL
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentDeliveryRun] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [DeliveryRunID] bigint NOT NULL DEFAULT 0,
+    [IsPickup] int NOT NULL DEFAULT 0,
+    [Sequence] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_CNImportExceptions] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [LogWhen] datetime NULL,
+    [RawDataLine] nvarchar(255) NOT NULL DEFAULT '',
+    [ErrorMessage] nvarchar(255) NOT NULL DEFAULT '',
+    [ConsignmentImportExceptionTypeID] bigint NOT NULL DEFAULT 0,
+    [IsExceptionCleared] int NOT NULL DEFAULT 0,
+    [FileName] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentPallet] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PODID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [PalletCompanyID] bigint NOT NULL DEFAULT 0,
+    [QtyIn] decimal(18,6) NOT NULL DEFAULT 0,
+    [QtyOut] decimal(18,6) NOT NULL DEFAULT 0,
+    [PalletTransferNo] nvarchar(255) NOT NULL DEFAULT '',
+    [QtyExchange] decimal(18,6) NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SenderReceiverDefault] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [MandatoryWeightFlag] int NOT NULL DEFAULT 0,
+    [SenderID] bigint NOT NULL DEFAULT 0,
+    [ReceiverID] bigint NOT NULL DEFAULT 0,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [ApplyConMinimumFlag] int NOT NULL DEFAULT 0,
+    [DoNotApplyConMinimumFlag] int NOT NULL DEFAULT 0,
+    [ApplyHandUnloadFlag] int NOT NULL DEFAULT 0,
+    [DoNotApplyHandUnloadFlag] int NOT NULL DEFAULT 0,
+    [MandatoryCubicFlag] int NOT NULL DEFAULT 0,
+    [ConsolidateInwardConsignments] int NOT NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [UpdatedByID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
 -- Number series of consignments and manifests (clsCommonFunctions.GenerateNumber: NumField1 the
 -- length, NumField2 the first number, TextField1/TextField2 the table and column, TextField3 the prefix).
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES ('AUTO_NUMBER', 'CONSIGNMENT', 'Consignment number', 8, 1, 'TMS_Consignment', 'Consignment_Number', 'CN')
