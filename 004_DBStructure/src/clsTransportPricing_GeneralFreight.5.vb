@@ -336,7 +336,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                     typWeightSrch.SearchQuantity = 0
                     eTrueFalseError = typPricingCode.SearchPricingValues(typWeightSrch, True, True, bLineContainsCube)         'query for dimension pricing values but continue regardless of if any charges are found
                     'Check if there is a successful result
-                    If eTrueFalseError = TrueFalseErrorType.Success Then
+                    If eTrueFalseError = TrueFalseErrorType.True Then
                         'check if the weight rule is to use cumulative breaks
                         bHasItemBasedBreaks = (typMainPricingCode.GetFeedBackEnum(enumPricingTableType.WeightBandRuleBP_16) = 2)
                         ' The calculation method and the cumulative break rule are always read
@@ -395,7 +395,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                                                 'keep the latest pricing search object for weight charge calculation
                                                 typMainPricingCode.LastPricingSearch = CType(typWeightSrch.Clone, cls_PricingSearch)
                                             End If
-                                            If eTrueFalseError = TrueFalseErrorType.Success Then
+                                            If eTrueFalseError = TrueFalseErrorType.True Then
                                                 'check if max qty is exceeded and cap the charged volume against it if needed
                                                 If typWeightSrch.ExceededMaxQtyCapping Then
                                                     ' Caps the charged volume so the running total does
@@ -539,7 +539,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                                             ' unless colSurcharges already holds that code.
                                             If typPricingCode IsNot typMainPricingCode Then Exit Select 'only the main pricing code calculates the rates
 
-                                            If eTrueFalseError = TrueFalseErrorType.Success Then
+                                            If eTrueFalseError = TrueFalseErrorType.True Then
                                                 typWeightSrch.ExceededMaxQtyCapping()
                                                 If (.OverrideSubTotal = YesNoType.No) And (._ChargeOverrideSubtotal = YesNoType.No) Then
                                                     Dim decDiffMin As Decimal = 0
@@ -603,7 +603,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                                                     typConsignment.ConsignmentCalcDescription.AppendLine(sCubicMessage)
                                                 End If
                                             End If
-                                            If eTrueFalseError = TrueFalseErrorType.Success Then
+                                            If eTrueFalseError = TrueFalseErrorType.True Then
                                                 If _bUseTonnesForWeightCalculation Then
                                                     ' The actual weight is used only for the "Weight"
                                                     ' text below.

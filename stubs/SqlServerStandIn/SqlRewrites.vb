@@ -333,6 +333,12 @@ Friend Module SqlRewrites
     Friend Function RewriteStatement(ByVal sText As String) As String
         ' dbo. prefix (the bracketed [dbo]. went in Mask).
         sText = Regex.Replace(sText, "\bdbo\s*\.\s*", "", RX_OPT)
+        ' information_schema.columns: the tables' columns as SQL Server lists them (type name, length of n/var/char).
+        sText = Regex.Replace(sText, "\binformation_schema\s*\.\s*columns\b",
+                              "(SELECT [M].[name] COLLATE NOCASE AS table_name, [C].[name] COLLATE NOCASE AS column_name, " &
+                              "lower(trim(substr([C].[type], 1, instr([C].[type] || '(', '(') - 1))) COLLATE NOCASE AS data_type, " &
+                              "CASE WHEN instr([C].[type], '(') > 0 THEN CAST(substr([C].[type], instr([C].[type], '(') + 1) AS INTEGER) END AS character_maximum_length " &
+                              "FROM sqlite_master AS [M] JOIN pragma_table_info([M].[name]) AS [C] WHERE [M].[type] = 'table') AS columns", RX_OPT)
         ' Table hints: WITH (NOLOCK), (NOLOCK).
         sText = Regex.Replace(sText, "(\bWITH\s*)?\(\s*NOLOCK\s*\)", " ", RX_OPT)
         ' Last identity value of this connection.

@@ -77,7 +77,7 @@ Public Class MessagingJobTests
         Dim drwLine As DataRow = gtypConnection.dbcConnector.GetDataSet("SELECT * FROM [EmailLogLines]").Tables(0).Rows(0)
         Assert.Equal("Account D100 of Harbour Traders", drwLine("Subject"))
         Assert.Equal("<p>Dear customer</p>", drwLine("Emailbody"))
-        Assert.Equal(CLng(Scalar("SELECT [ID] FROM [Param] WHERE [Code] = 'READY'")), CLng(drwLine("StatusID")))
+        Assert.Equal(CLng(Scalar("SELECT [ID] FROM [Param] WHERE [Param] = 'EMAILLOGDETAIL_STATUS' AND [Code] = 'READY'")), CLng(drwLine("StatusID")))
         Assert.Equal({"accounts@harbour.example", "owner@harbour.example"},
                      gtypConnection.dbcConnector.GetDataSet("SELECT [EmailAddress] FROM [EmailLogLineAddress] ORDER BY [ID]").Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString))
     End Sub
@@ -93,7 +93,7 @@ Public Class MessagingJobTests
         End Using
         Using typEmailLog As New DBStructure.clsEmailLog(gtypConnection)
             Assert.True(typEmailLog.CreateOutstandingEmail())
-            Assert.Equal(CLng(Scalar("SELECT [ID] FROM [Param] WHERE [Code] = 'REJECTED'")), CLng(Scalar("SELECT [StatusID] FROM [EmailLogLines]")))
+            Assert.Equal(CLng(Scalar("SELECT [ID] FROM [Param] WHERE [Param] = 'EMAILLOGDETAIL_STATUS' AND [Code] = 'REJECTED'")), CLng(Scalar("SELECT [StatusID] FROM [EmailLogLines]")))
             Assert.Equal(0L, CLng(Scalar("SELECT COUNT(*) FROM [EmailLogLineAddress]")))
             Assert.False(typEmailLog.CreateOutstandingEmail())
         End Using
