@@ -3794,7 +3794,8 @@ INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [
 
 -- The transport status lists (clsParamVar finds each by its enum value in NumField1):
 -- TRACKING_LOCATION e_LocationReferenceType, TRACKING_STATUS e_TrackingStatus,
--- MANIFEST_STATUS e_ManifestStatus, CONSIGN_OPER_STATUS eConsignOperStatus.
+-- MANIFEST_STATUS e_ManifestStatus, CONSIGN_OPER_STATUS eConsignOperStatus (its Code too, which
+-- clsMeterReading looks up).
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRACKING_LOCATION', 'PICKUP', 'Pickup', 1)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRACKING_LOCATION', 'DEST', 'Destination', 2)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRACKING_LOCATION', 'DEPOT', 'Depot', 3)
@@ -3821,14 +3822,14 @@ INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MANIF
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MANIFEST_STATUS', 'IN_TRANSIT', 'In transit', 1)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MANIFEST_STATUS', 'ARRIVED', 'Arrived', 2)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MANIFEST_STATUS', 'COMPLETED', 'Completed', 3)
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CONSIGN_OPER_STATUS', 'CANCELLED', 'Cancelled', -1)
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CONSIGN_OPER_STATUS', 'BOOKED', 'Booked', 0)
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CONSIGN_OPER_STATUS', 'SCHEDULED', 'Scheduled', 1)
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CONSIGN_OPER_STATUS', 'CONFIRMED', 'Confirmed', 2)
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CONSIGN_OPER_STATUS', 'MANIFESTED', 'Manifested', 3)
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CONSIGN_OPER_STATUS', 'ARRIVED', 'Arrived', 4)
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CONSIGN_OPER_STATUS', 'DELIVERED', 'Delivered', 5)
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CONSIGN_OPER_STATUS', 'POD', 'POD', 6)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CONSIGN_OPER_STATUS', '-1', 'Cancelled', -1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CONSIGN_OPER_STATUS', '0', 'Booked', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CONSIGN_OPER_STATUS', '1', 'Scheduled', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CONSIGN_OPER_STATUS', '2', 'Confirmed', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CONSIGN_OPER_STATUS', '3', 'Manifested', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CONSIGN_OPER_STATUS', '4', 'Arrived', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CONSIGN_OPER_STATUS', '5', 'Delivered', 5)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CONSIGN_OPER_STATUS', '6', 'POD', 6)
 GO
 
 
