@@ -4830,7 +4830,8 @@ CREATE TABLE [Notification] (
     [NotificationProcessedDate] datetime NULL,
     [EventGroupGuid] uniqueidentifier NULL,
     [NumberAttempts] int NOT NULL DEFAULT 0,
-    [SuspendedFlag] int NOT NULL DEFAULT 0
+    [SuspendedFlag] int NOT NULL DEFAULT 0,
+    [LastError] nvarchar(max) NULL
 )
 GO
 
@@ -4844,6 +4845,31 @@ CREATE TABLE [NotificationRecipient] (
     [Email] nvarchar(255) NULL,
     [Phone] nvarchar(50) NULL,
     [Sent] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [EventFieldAvailable] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [EventTypeID] bigint NOT NULL DEFAULT 0,
+    [TableName] nvarchar(100) NOT NULL DEFAULT '',
+    [FieldName] nvarchar(100) NOT NULL DEFAULT '',
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [EventFieldSetup] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [EventFieldID] bigint NOT NULL DEFAULT 0,
+    [EventSetupID] bigint NOT NULL DEFAULT 0,
+    [EventTypeID] bigint NOT NULL DEFAULT 0,
+    [SenderReceiverID] bigint NOT NULL DEFAULT 0,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [OrderPosition] int NOT NULL DEFAULT 0,
+    [IndentLevel] int NOT NULL DEFAULT 0,
+    [Alias] nvarchar(100) NOT NULL DEFAULT '',
+    [ExportFormat] nvarchar(100) NULL,
+    [Attributes] nvarchar(max) NULL
 )
 GO
 

@@ -1,7 +1,8 @@
 ' Stand-in for SQL Server and the MS Access engine on SQLite (Mono.Data.Sqlite): not a database server.
 ' This module holds every rewrite from the project's T-SQL / Access SQL to SQLite, each small and
 ' named here, and nothing else: masking of literals (N'..', [dbo]., Access #dates#, date literal
-' forms), splitting of batches without semicolons, and the rewrites of one statement (TOP, ISNULL,
+' forms), splitting of batches without semicolons, and the rewrites of one statement (TOP,
+' alias = expression in a select list, ISNULL,
 ' @@IDENTITY/SCOPE_IDENTITY, @@ROWCOUNT, DATEADD/DATEDIFF/DATEPART parts, LEFT/RIGHT, CONVERT/CAST
 ' (to dates, DECIMAL(p, s) to text), + beside text, NOLOCK hints, DELETE without FROM, UPDATE/DELETE
 ' .. FROM .. JOIN, (SELECT) UNION (SELECT), CREATE TABLE identity keys, (MAX) and case-insensitive
@@ -339,6 +340,8 @@ Friend Module SqlRewrites
                               "lower(trim(substr([C].[type], 1, instr([C].[type] || '(', '(') - 1))) COLLATE NOCASE AS data_type, " &
                               "CASE WHEN instr([C].[type], '(') > 0 THEN CAST(substr([C].[type], instr([C].[type], '(') + 1) AS INTEGER) END AS character_maximum_length " &
                               "FROM sqlite_master AS [M] JOIN pragma_table_info([M].[name]) AS [C] WHERE [M].[type] = 'table') AS columns", RX_OPT)
+        ' SELECT alias = expression: SQLite reads a comparison.
+        sText = RewriteSelectAliases(sText)
         ' Table hints: WITH (NOLOCK), (NOLOCK).
         sText = Regex.Replace(sText, "(\bWITH\s*)?\(\s*NOLOCK\s*\)", " ", RX_OPT)
         ' Last identity value of this connection.
@@ -375,6 +378,46 @@ Friend Module SqlRewrites
         If sText.TrimStart().StartsWith("(") Then sText = RewriteBracketedCompound(sText)
         ' TOP n becomes LIMIT n at the end of its SELECT.
         sText = RewriteTop(sText)
+        Return sText
+    End Function
+
+    ''' <summary>
+    ''' alias = expression, an item of a SELECT's own select list (between SELECT [DISTINCT/TOP n] and
+    ''' its FROM, at its paren depth) that starts with a plain or bracketed name, becomes expression
+    ''' AS alias. SET lists, conditions and SELECT @v = .. stay as they are.
+    ''' </summary>
+    Private Function RewriteSelectAliases(ByVal sText As String) As String
+        Dim rgxSelect As New Regex("(?<![\w@#$])SELECT\s+(?:(?:DISTINCT|ALL)\s+)?(?:TOP\s*(?:\(\s*\d+\s*\)|\d+)(?:\s+PERCENT)?\s+)?", RX_OPT)
+        Dim rgxEnd As New Regex("\G(?:FROM|INTO|WHERE|GROUP|HAVING|ORDER|UNION|EXCEPT|INTERSECT)(?![\w@#$])", RX_OPT)
+        Dim rgxItem As New Regex("^\s*(\x02\d+\x02|[A-Za-z_]\w*)\s*=(.*)$", RX_OPT Or RegexOptions.Singleline)
+        ' The last SELECT first, so a rewrite never moves a SELECT still to come.
+        For Each mtcSelect As Match In rgxSelect.Matches(sText).Cast(Of Match).Reverse()
+            Dim iStart As Integer = mtcSelect.Index + mtcSelect.Length
+            Dim lstItems As New List(Of String)
+            Dim iItemStart As Integer = iStart
+            Dim iDepth As Integer = 0
+            Dim i As Integer = iStart
+            Do While i < sText.Length
+                Dim c As Char = sText(i)
+                If c = "("c Then
+                    iDepth += 1
+                ElseIf c = ")"c Then
+                    If iDepth = 0 Then Exit Do
+                    iDepth -= 1
+                ElseIf iDepth = 0 AndAlso c = ";"c Then
+                    Exit Do
+                ElseIf iDepth = 0 AndAlso c = ","c Then
+                    lstItems.Add(sText.Substring(iItemStart, i - iItemStart)) : iItemStart = i + 1
+                ElseIf iDepth = 0 AndAlso Char.IsLetter(c) AndAlso Not IsWordChar(sText(i - 1)) AndAlso rgxEnd.IsMatch(sText, i) Then
+                    Exit Do
+                End If
+                i += 1
+            Loop
+            lstItems.Add(sText.Substring(iItemStart, i - iItemStart))
+            If Not lstItems.Exists(Function(sItem) rgxItem.IsMatch(sItem)) Then Continue For
+            Dim sList As String = String.Join(",", lstItems.Select(Function(sItem) rgxItem.Replace(sItem, " $2 AS $1 ")))
+            sText = sText.Substring(0, iStart) & sList & sText.Substring(i)
+        Next
         Return sText
     End Function
 

@@ -2,7 +2,8 @@
 ' A command runs a T-SQL batch: it splits it into statements (SqlRewrites), keeps DECLAREd
 ' variables, follows IF [NOT] EXISTS .. ELSE and BEGIN .. END, and hands each statement, rewritten,
 ' to SQLite. Result sets come back as DataTables through a DataTableReader. A CREATE FUNCTION batch
-' keeps its scalar function in the database, to be put in place of its calls.
+' keeps its scalar function in the database, to be put in place of its calls; a CREATE TABLE gets
+' triggers that store its bit columns as SQL Server does.
 Imports System.Text.RegularExpressions
 
 Public Class StandInCommand
@@ -233,10 +234,40 @@ Public Class StandInCommand
                     typState.Result.RecordsAffected += rdrResult.RecordsAffected
                 End If
             End Using
+            If Regex.IsMatch(sUnit, "^CREATE\s+TABLE\b", RegexOptions.IgnoreCase) Then AddBitTriggers(cmdSqlite, sSQL)
         End Using
 
         Return dtResult
     End Function
+
+    ''' <summary>
+    ''' SQL Server's bit column stores 1 for any value but 0 and NULL (code writes CInt(True), -1);
+    ''' each bit column of the table sCreateTable creates gets triggers that set such a value to 1
+    ''' after INSERT and UPDATE.
+    ''' </summary>
+    Private Shared Sub AddBitTriggers(ByVal cmdSqlite As SqliteCommand, ByVal sCreateTable As String)
+        Dim mtcTable As Match = Regex.Match(sCreateTable, "^\s*CREATE\s+TABLE\s+(?:IF\s+NOT\s+EXISTS\s+)?(?:\[([^\]]+)\]|""([^""]+)""|([^\s(]+))", RegexOptions.IgnoreCase)
+        If Not mtcTable.Success Then Exit Sub
+        Dim sTable As String = mtcTable.Groups(1).Value & mtcTable.Groups(2).Value & mtcTable.Groups(3).Value
+        Dim lstColumns As New List(Of String)
+        cmdSqlite.Parameters.Clear()
+        cmdSqlite.CommandText = "SELECT [name] FROM pragma_table_info(@Table) WHERE [type] = 'bit' COLLATE NOCASE"
+        cmdSqlite.Parameters.Add(New SqliteParameter("@Table", sTable))
+        Using rdrColumns As SqliteDataReader = cmdSqlite.ExecuteReader()
+            Do While rdrColumns.Read()
+                lstColumns.Add(rdrColumns.GetString(0))
+            Loop
+        End Using
+        cmdSqlite.Parameters.Clear()
+        For Each sColumn As String In lstColumns
+            For Each sEvent As String In {"INSERT", "UPDATE OF [" & sColumn & "]"}
+                cmdSqlite.CommandText = "CREATE TRIGGER IF NOT EXISTS [StandIn_Bit_" & sTable & "_" & sColumn & "_" & sEvent.Substring(0, 6) & "] " &
+                                        "AFTER " & sEvent & " ON [" & sTable & "] WHEN NEW.[" & sColumn & "] NOT IN (0, 1) " &
+                                        "BEGIN UPDATE [" & sTable & "] SET [" & sColumn & "] = 1 WHERE rowid = NEW.rowid; END"
+                cmdSqlite.ExecuteNonQuery()
+            Next
+        Next
+    End Sub
 
     ''' <summary>
     ''' Reads a result set into a DataTable without key constraints; repeated names get 1, 2, ..

@@ -105,7 +105,7 @@ Public Class MessagingJobTests
             ' The set-up screens' rows: events and notifications switched on, the event type naming its
             ' data query, the e-mail delivery and the debtor's event set-up with its e-mail template.
             Dim lYesID As Long = CLng(Scalar("SELECT [ID] FROM [Param] WHERE [Param] = 'YESNO' AND [Code] = 'Yes'"))
-            For Each sPreference As String In {"ENABLE_EVENTS", "CREATE_NOTIFICATIONS"}
+            For Each sPreference As String In {"ENABLE_EVENTS", "CREATE_NOTIFICATIONS", "PROCESS_NOTIFICATIONS"}
                 Assert.True(.ExecSQL("INSERT INTO [ClientPreferences] ([FieldName], [DefaultID]) VALUES (@Name, @Yes)", New Hashtable From {{"@Name", sPreference}, {"@Yes", lYesID}}))
             Next
             Dim sParam As String = "INSERT INTO [Param] ([Param], [Code], [NumField1], [NumField3], [TextField1]) VALUES (@Param, @Code, @NumField1, 0, @TextField1)"
@@ -140,6 +140,8 @@ Public Class MessagingJobTests
             ' The event is processed: a second run makes nothing more.
             Assert.Equal(0, DBStructure.clsCreateNotification.CreateNotifications(gtypConnection).NotificationsCreated)
             Assert.Equal(1L, CLng(Scalar("SELECT COUNT(*) FROM [Notification]")))
+            ' Both preferences on: the event's notification is enabled, and the notification run selects it.
+            Assert.Equal(1, .GetDataSet(DBStructure.clsProcessNotification.GetSQL_NotificationsToProcess()).Tables(0).Rows.Count)
         End With
     End Sub
 

@@ -92,13 +92,14 @@ Public Class WarehouseJobTests
         Assert.Equal({10D, 10D, 10D}, Stock())
         Assert.Equal(1L, CLng(Scalar("SELECT COUNT(*) FROM [WMS_StockAdjustmentLine]")))
 
-        ' Four despatched by the server's queue: out of every level, as one despatch transaction, the entry done.
+        ' Four despatched by the server's queue: out of every level, as one despatch transaction, the entry done, nothing reported.
         Dim lOrderID As Long = QueuePickedOrder(4)
         DBStructure.clsServerQueue.ProcessQueue(gtypConnection, Nothing, True)
         Assert.Equal(0L, CLng(Scalar("SELECT COUNT(*) FROM [ServerQueue]")))
         Assert.Equal({6D, 6D, 6D}, Stock())
         Assert.Equal(-4D, CDec(Scalar("SELECT [Qty] FROM [WMS_StockTransaction] WHERE [TransactionType] = @Type AND [ReferenceID] = @OrderID",
                                       New Hashtable From {{"@Type", CInt(StockTransType.STOCKDESPATCH)}, {"@OrderID", lOrderID}})))
+        Assert.Equal("", gchlHandler.GetMessageHistory())
     End Sub
 
     <Fact>
