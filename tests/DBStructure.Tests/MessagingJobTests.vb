@@ -37,7 +37,9 @@ Public Class MessagingJobTests
                                           New Object() {"EMAILLOG_STATUS", "OUTSTANDING", CInt(EnumEmailLogStatus.Outstanding), 0, "", "", ""},
                                           New Object() {"EMAILLOGDETAIL_STATUS", "OUTSTANDING", CInt(EnumEmailLogDetailStatus.Outstanding), 0, "", "", ""},
                                           New Object() {"EMAILLOGDETAIL_STATUS", "READY", CInt(EnumEmailLogDetailStatus.readytosend), 0, "", "", ""},
-                                          New Object() {"EMAILLOGDETAIL_STATUS", "REJECTED", CInt(EnumEmailLogDetailStatus.Rejected), 0, "", "", ""}}
+                                          New Object() {"EMAILLOGDETAIL_STATUS", "REJECTED", CInt(EnumEmailLogDetailStatus.Rejected), 0, "", "", ""},
+                                          New Object() {"EMAILLOG_RUN_TYPE", "NOTIFICATION", CInt(EnumEmailLogRunType.Notification), 0, "", "", ""},
+                                          New Object() {"EMAILLOGDETAIL_RUN_TYPE", "NOTIFICATION", CInt(EnumEmailLogDetailRunType.Notification), 0, "", "", ""}}
                 Assert.True(.ExecSQL(sParam, New Hashtable From {{"@Param", oRow(0)}, {"@Code", oRow(1)}, {"@NumField1", oRow(2)}, {"@NumField2", oRow(3)}, {"@TextField1", oRow(4)}, {"@TextField2", oRow(5)}, {"@TextField3", oRow(6)}}))
             Next
             Assert.True(.ExecSQL("INSERT INTO [Debtor] ([DebtorNo], [DebtorName]) VALUES (@No, @Name)", New Hashtable From {{"@No", "D100"}, {"@Name", "Harbour Traders"}}))
@@ -140,8 +142,8 @@ Public Class MessagingJobTests
             ' The event is processed: a second run makes nothing more.
             Assert.Equal(0, DBStructure.clsCreateNotification.CreateNotifications(gtypConnection).NotificationsCreated)
             Assert.Equal(1L, CLng(Scalar("SELECT COUNT(*) FROM [Notification]")))
-            ' Both preferences on: the event's notification is enabled, and the notification run selects it.
-            Assert.Equal(1, .GetDataSet(DBStructure.clsProcessNotification.GetSQL_NotificationsToProcess()).Tables(0).Rows.Count)
+            ' Both preferences on: the event's notification is enabled, and the notification run sends it.
+            Assert.Equal(1, DBStructure.clsProcessNotification.ProcessNotifications(gtypConnection).NotificationsProcessed)
         End With
     End Sub
 
