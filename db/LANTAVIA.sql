@@ -3041,7 +3041,6 @@ GO
 -- ---------------------------------------------------------------- Business-layer jobs 24 to 28 (004_DBStructure)
 
 -- Transport: consignments, manifests, freight
--- @@ job24 tables
 CREATE TABLE [Address] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Address] nvarchar(max) NOT NULL DEFAULT '',
@@ -3834,7 +3833,6 @@ GO
 
 
 -- Warehouse: stock, bins, orders
--- @@ job25 tables
 CREATE TABLE [WMS_BinLocation] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [WarehouseID] bigint NOT NULL DEFAULT 0,
@@ -4243,7 +4241,6 @@ GO
 
 
 -- Finance: invoices, journals, GL
--- @@ job26 tables
 -- The company's own details, one row (clsCompanyInfo); OperCurrencyID is the operating currency
 -- that journal posting books as currency 0.
 CREATE TABLE [CompanyInfo] (
@@ -4558,7 +4555,6 @@ GO
 
 
 -- Manufacturing: BOM, jobs, batch cards
--- @@ job27 tables
 
 CREATE TABLE [MFG_BOM] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
@@ -4744,7 +4740,6 @@ INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BATCH
 GO
 
 -- Messaging and integration: e-mail, notifications, imports
--- @@ job28 tables
 
 -- Document templates: letters e-mailed to a debtor (clsDocumentTemplate, clsEmail_DocumentTemplate)
 CREATE TABLE [DocumentTemplate] (
