@@ -2514,7 +2514,9 @@ CREATE TABLE [UnavailableDates] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [DateDayUnavail] datetime NULL,
     [WarehouseID] bigint NOT NULL DEFAULT 0,
-    [UnavailReasonID] bigint NOT NULL DEFAULT 0
+    [UnavailReasonID] bigint NOT NULL DEFAULT 0,
+    [TypeID] int NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1
 )
 GO
 
@@ -3831,6 +3833,31 @@ INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CONSI
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CONSIGN_OPER_STATUS', '6', 'POD', 6)
 GO
 
+
+-- Area-to-area links (clsAreaToArea: the charge zone, distance and hours between two pickup and
+-- delivery areas for the customers linked to it; the delivery date and freight pricing read it).
+CREATE TABLE [AreaToArea] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SenderAreaID] bigint NOT NULL DEFAULT 0,
+    [ReceiverAreaID] bigint NOT NULL DEFAULT 0,
+    [ChargeZoneID] bigint NOT NULL DEFAULT 0,
+    [NumberKMs] float NOT NULL DEFAULT 0,
+    [NumberHours] float NOT NULL DEFAULT 0,
+    [ReciprocalFlag] int NOT NULL DEFAULT 1,
+    [Active] int NOT NULL DEFAULT 1,
+    [DateCreated] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [DateUpdated] datetime NULL,
+    [UpdatedByID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [AreaToAreaCustomer] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AreaToAreaID] bigint NOT NULL DEFAULT 0,
+    [DebtorID] bigint NOT NULL DEFAULT 0
+)
+GO
 
 -- Warehouse: stock, bins, orders
 CREATE TABLE [WMS_BinLocation] (
