@@ -14,7 +14,7 @@ Public Class clsBarCodeInfo
     Public Shared Function GetBarCodeInfo(ByVal sBarCodeInfoCode As String, ByVal typConnection As IConnectionVars) As cls_BarCodeInfo
         Dim typBarCodeInfo As New cls_BarCodeInfo
         Try
-            Dim dtsData As DataSet = typConnection.dbcConnector.GetDataSet("SELECT * FROM [BarCodeInfo] WHERE [Code] = @Code", "Table", New Hashtable From {{"@Code", sBarCodeInfoCode}})
+            Dim dtsData As DataSet = typConnection.dbcConnector.GetDataSet("SELECT * FROM [BarCodeInfo] WHERE [Code] = @Code", "Table", New Hashtable From {{"@Code", If(sBarCodeInfoCode, "")}})
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsData)
                 Case TrueFalseErrorType._Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)

@@ -626,10 +626,10 @@ Partial Public Class clsBatchCard
                 htParameters.Add("@ID", lID)
             ElseIf eSearch = AdvancedTextBox.eSearchField.Code Then
                 strSQLStatement += " WHERE [VALLATRO_BatchCard].[BatchNumber] = @Code"
-                htParameters.Add("@Code", sCode)
+                htParameters.Add("@Code", If(sCode, ""))
             ElseIf eSearch = AdvancedTextBox.eSearchField.Description Then
                 strSQLStatement += " WHERE [VALLATRO_BatchCard].[BatchNumber] = @Description"
-                htParameters.Add("@Description", sDescription)
+                htParameters.Add("@Description", If(sDescription, ""))
             Else
                 Return False
             End If

@@ -59,7 +59,7 @@ Public Class clsBranch
                     sSQL = GetSQL_Branch(typConnection, " WHERE [Name] = @Name")
             End Select
 
-            dsData = typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@ID", lID}, {"@Code", sCode}, {"@Name", sDescription}})
+            dsData = typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@ID", lID}, {"@Code", If(sCode, "")}, {"@Name", If(sDescription, "")}})
 
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dsData)
                 Case TrueFalseErrorType._Error

@@ -480,8 +480,10 @@ Partial Public Class clsCustomerOrder
                 sbSQL.AppendLine("UPDATE CustomerOrderBatchDetail SET ProdWHBatchBinID = @TargetID" & sMove & " WHERE ID = @ReservationID" & sMove)
                 htMoves.Add("@TargetID" & sMove, lTargetID)
                 htMoves.Add("@ReservationID" & sMove, CLng(rowReservation("ID")))
-                sbSQL.AppendLine(clsProductWarehouseBatchBin.GetSQL_IncreaseAmounts(-dQty, 0, lProdWHBatchBinID, typConnection))
-                sbSQL.AppendLine(clsProductWarehouseBatchBin.GetSQL_IncreaseAmounts(dQty, 0, lTargetID, typConnection))
+                sbSQL.AppendLine("UPDATE [WMS_ProdWHBatchBin] SET [ReservedQty] = [ReservedQty] - @Qty" & sMove & " WHERE [ID] = @FromBinID" & sMove)
+                sbSQL.AppendLine("UPDATE [WMS_ProdWHBatchBin] SET [ReservedQty] = [ReservedQty] + @Qty" & sMove & " WHERE [ID] = @TargetID" & sMove)
+                htMoves.Add("@Qty" & sMove, dQty)
+                htMoves.Add("@FromBinID" & sMove, lProdWHBatchBinID)
                 dExcess -= dQty
             Next
             If sbSQL.Length = 0 Then Return False

@@ -44,7 +44,8 @@ Public Class clsDebtorDocumentFormat
     ''' </summary>
     Private Shared Function GetFormatValue(ByVal sSQL_DebtorID As String, ByVal htParameters As Hashtable, ByVal eReportItem As enumLANTAVIAFormsReportItem, ByVal sColumn As String, ByVal typConnection As IConnectionVars) As Long
         Try
-            Dim sSQL As String = " SELECT TOP 1 [" & sColumn & "] FROM [DebtorDocumentFormat] WHERE [DebtorID] = (" & sSQL_DebtorID & ") AND [ReportItemID] = " & CInt(eReportItem)
+            Dim sSQL As String = " SELECT TOP 1 [" & sColumn & "] FROM [DebtorDocumentFormat] WHERE [DebtorID] = (" & sSQL_DebtorID & ") AND [ReportItemID] = @ReportItemID "
+            htParameters("@ReportItemID") = CInt(eReportItem)
             Dim dtsFormat As DataSet = typConnection.dbcConnector.GetDataSet(sSQL, "Table", htParameters)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsFormat)
                 Case TrueFalseErrorType.False

@@ -176,7 +176,7 @@ Public Class clsEvent
         ' update write this number as it stands.
         typEvent.NotificationEnabled = CInt(bCreateNotification AndAlso bProcNotification)
 
-        'Set Event Param and get Delay Param (NumField3, as the notification run reads it)
+        'Set Event Param and get Delay Param
         Dim decDelay As Decimal = clsParamVar.GetNumericValue(typConnection, "EVENTTYPE", ReturnTypes.NumField1, eventType, ReturnTypes.NumField3, False, False)
         ' Convert.ToInt64 on a Decimal rounds to the nearest whole number, and halves go to the
         ' even neighbour. A delay of 2.5 becomes 2, 3.5 becomes 4, and 10.4 becomes 10.

@@ -87,10 +87,10 @@ Public Class clsPrincipal
                     htParameters.Add("@ID", lID)
                 Case AdvancedTextBox.eSearchField.Code
                     sSQL &= " WHERE [Debtor].[DebtorNo] = @Code"
-                    htParameters.Add("@Code", sCode)
+                    htParameters.Add("@Code", If(sCode, ""))
                 Case AdvancedTextBox.eSearchField.Description
                     sSQL &= " WHERE [Debtor].[DebtorName] = @Description"
-                    htParameters.Add("@Description", sDescription)
+                    htParameters.Add("@Description", If(sDescription, ""))
                 Case Else
                     Return False
             End Select

@@ -299,10 +299,10 @@ Partial Public Class clsSalesOrder
                 htParameters.Add("@ID", lID)
             ElseIf eSearch = AdvancedTextBox.eSearchField.Code Then
                 strSQLStatement += " WHERE [SalesOrder].[OrderNo] = @Code"
-                htParameters.Add("@Code", sCode)
+                htParameters.Add("@Code", If(sCode, ""))
             ElseIf eSearch = AdvancedTextBox.eSearchField.Description Then
                 strSQLStatement += " WHERE [SalesOrder].[OrderNo] = @Description"
-                htParameters.Add("@Description", sDescription)
+                htParameters.Add("@Description", If(sDescription, ""))
             Else
                 Return False
             End If

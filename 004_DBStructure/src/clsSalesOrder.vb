@@ -727,7 +727,7 @@ Partial Public Class clsSalesOrder
                 Dim htParameters As Hashtable = Nothing
                 If bIsBackOrder Then
                     sSQL &= "SET @OrderNo = @BackOrderOrderNo" & vbNewLine
-                    htParameters = New Hashtable From {{"@BackOrderOrderNo", typSalesOrder.OrderNo}}
+                    htParameters = New Hashtable From {{"@BackOrderOrderNo", If(typSalesOrder.OrderNo, "")}}
                 Else
                     typSalesOrder.BackOrderNo = "00"
                     sSQL &= "SET @OrderNo = (" & clsCommonFunctions.GenerateNumber(typConnection, clsAutoNumber.SalesOrder,

@@ -407,7 +407,7 @@ Partial Public Class clsStockOrder
             ' The next back order number of the order number, as wide as the current one.
             Dim htParameters As New Hashtable
             Dim iNext As Integer = 0
-            Dim dtsNumbers As DataSet = typConnection.dbcConnector.GetDataSet("SELECT BackOrderNo FROM StockOrder WHERE OrderNo = @OrderNo", "Table", New Hashtable From {{"@OrderNo", typStockOrder.OrderNo}})
+            Dim dtsNumbers As DataSet = typConnection.dbcConnector.GetDataSet("SELECT BackOrderNo FROM StockOrder WHERE OrderNo = @OrderNo", "Table", New Hashtable From {{"@OrderNo", If(typStockOrder.OrderNo, "")}})
             If typConnection.dbcConnector.DatasetIsEmpty(dtsNumbers) = TrueFalseErrorType._False Then
                 For Each row As DataRow In dtsNumbers.Tables(0).Rows
                     iNext = Math.Max(iNext, CInt(Val(row.Item("BackOrderNo").ToString)) + 1)
@@ -813,10 +813,10 @@ Partial Public Class clsStockOrder
                 htParameters.Add("@ID", lID)
             ElseIf eSearch = AdvancedTextBox.eSearchField.Code Then
                 strSQLStatement += " WHERE [StockOrder].[OrderNo] = @Code"
-                htParameters.Add("@Code", sCode)
+                htParameters.Add("@Code", If(sCode, ""))
             ElseIf eSearch = AdvancedTextBox.eSearchField.Description Then
                 strSQLStatement += " WHERE [StockOrder].[Reference] = @Description"
-                htParameters.Add("@Description", sDescription)
+                htParameters.Add("@Description", If(sDescription, ""))
             Else
                 Return False
             End If

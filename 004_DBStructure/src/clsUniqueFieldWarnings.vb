@@ -55,7 +55,7 @@ Public Class clsUniqueFieldWarnings
             If sTable = "" Then Return eUniqueFieldWarningReturnType.FieldIsValid
             Dim sSQL As String = "SELECT COUNT(*) AS [Duplicates] FROM [" & sTable & "] WHERE [" & sColumn & "] = @Value" &
                                  " AND [" & sCustomerColumn & "] = @CustomerID AND [ID] <> @RecordID"
-            Dim dtsData As DataSet = typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@Value", sValue}, {"@CustomerID", lCustomerID}, {"@RecordID", lDatabaseRecordID}})
+            Dim dtsData As DataSet = typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@Value", If(sValue, "")}, {"@CustomerID", lCustomerID}, {"@RecordID", lDatabaseRecordID}})
             If typConnection.dbcConnector.DatasetIsEmpty(dtsData) = TrueFalseErrorType._Error Then
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 Return eUniqueFieldWarningReturnType.FieldIsValid

@@ -57,8 +57,8 @@ Public Class SecurityJobTests
         Return frmScreen.Controls.Find(sName, True).Single
     End Function
 
-    Private Shared Function Scalar(ByVal sSQL As String) As Object
-        Dim dtsResult As DataSet = gtypConnection.dbcConnector.GetDataSet(sSQL)
+    Private Shared Function Scalar(ByVal sSQL As String, Optional ByVal htParameters As Hashtable = Nothing) As Object
+        Dim dtsResult As DataSet = gtypConnection.dbcConnector.GetDataSet(sSQL, "Table", htParameters)
         Return dtsResult.Tables(0).Rows(0)(0)
     End Function
 
@@ -157,7 +157,7 @@ Public Class SecurityJobTests
         Ctl(frmGroup, "btnSave").PerformClick()
         Assert.Equal("", gchlHandler.GetMessageHistory())
         Dim lFunctionGroupID As Long = Scalar("SELECT [ID] FROM [FunctionGroup] WHERE [Code] = 'USERS'")
-        Assert.Equal(lFunctionGroupID, CLng(Scalar("SELECT [FunctionGroupID] FROM [Function_FunctionGroup] WHERE [FunctionID] = " & lFunctionID)))
+        Assert.Equal(lFunctionGroupID, CLng(Scalar("SELECT [FunctionGroupID] FROM [Function_FunctionGroup] WHERE [FunctionID] = @FunctionID", New Hashtable From {{"@FunctionID", lFunctionID}})))
 
         frmGroup = Open("mnuusergroup_entry")
         Ctl(frmGroup, "txtGroupName").Text = "CLERKS"

@@ -23,8 +23,9 @@ Public Class GeneralLedgerTests
 
             Assert.True(.ExecSQL("INSERT INTO [FMS_GL_ControlAccount] ([Code], [KeyID], [GL_AccountID], [GL_LocationID]) VALUES ('TRADE_CREDITOR', 0, @Account, @Location)",
                                  New Hashtable From {{"@Account", 7}, {"@Location", 3}}))
-            For Each sLine As String In {"7,3,'Trade creditor'", "8,3,'Freight'", "7,4,'Trade creditor elsewhere'"}
-                Assert.True(.ExecSQL("INSERT INTO [FMS_CreditorInvoiceDist] ([CreditorInvoiceID], [GL_AccountID], [GL_LocationID], [Description]) VALUES (1," & sLine & ")"))
+            For Each oLine As Object() In {New Object() {7, 3, "Trade creditor"}, New Object() {8, 3, "Freight"}, New Object() {7, 4, "Trade creditor elsewhere"}}
+                Assert.True(.ExecSQL("INSERT INTO [FMS_CreditorInvoiceDist] ([CreditorInvoiceID], [GL_AccountID], [GL_LocationID], [Description]) VALUES (1, @Account, @Location, @Description)",
+                                     New Hashtable From {{"@Account", oLine(0)}, {"@Location", oLine(1)}, {"@Description", oLine(2)}}))
             Next
             Dim sSQL As String = DBStructure.clsCreditorInvoiceDistribution.GetSQL_FMS_CreditorInvoiceDist(1, gtypConnection, True)
             Assert.Equal({"Freight", "Trade creditor elsewhere"}, .GetDataSet(sSQL).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r("Description").ToString))

@@ -55,7 +55,7 @@ Public Class ManufacturingJobTests
             .Processes = {NewProcess(1, 0, lChair, 1), NewProcess(2, 1, lFrame, 2, typFrame.ID), NewProcess(3, 1, lSeat, 1)}}
         Assert.True(DBStructure.clsBOM.InsertMFG_BOM(typChair, gtypConnection))
 
-        Dim typRead As cls_MFG_BOM = DBStructure.clsBOM.GetMFG_BOM(" WHERE [ID] = " & typChair.ID, False, gtypConnection)
+        Dim typRead As cls_MFG_BOM = DBStructure.clsBOM.GetMFG_BOM(" WHERE [ID] = (SELECT MAX([ID]) FROM [MFG_BOM])", False, gtypConnection)
         Assert.Equal(1, typRead.Version)
         Assert.Equal({lChair, lFrame, lLeg, lScrew, lSeat}, typRead.Processes.Select(Function(p) p.ProductID))
         Assert.Equal({1D, 2D, 8D, 16D, 1D}, typRead.Processes.Select(Function(p) p.SOHQuantity))

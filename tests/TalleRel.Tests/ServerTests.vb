@@ -200,7 +200,7 @@ Public Class ServerTests
 
     Private Shared Function StatusID(ByVal sCode As String) As Long
         Dim dbcMain As DBConnector.SQLServer = MainDatabase()
-        Dim lID As Long = CLng(dbcMain.GetDataSet("SELECT [ID] FROM [Param] WHERE [Param] = 'EMAILLOGDETAIL_STATUS' AND [Code] = '" & sCode & "'").Tables(0).Rows(0)(0))
+        Dim lID As Long = CLng(dbcMain.GetDataSet("SELECT [ID] FROM [Param] WHERE [Param] = 'EMAILLOGDETAIL_STATUS' AND [Code] = @Code", "Table", New Hashtable From {{"@Code", sCode}}).Tables(0).Rows(0)(0))
         dbcMain.CloseDatabase()
         Return lID
     End Function
