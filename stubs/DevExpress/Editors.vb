@@ -136,7 +136,6 @@ Namespace DevExpress.XtraEditors
         Friend Property EnterMoveNextControl As Boolean
         Public Property IsModified As Boolean
         Public ReadOnly Property LookAndFeel As New DevExpress.LookAndFeel.UserLookAndFeel
-        Friend Property StyleController As Object
         Public Property ToolTip As String = ""
         Friend Property SuperTip As Object
 
@@ -273,14 +272,6 @@ Namespace DevExpress.XtraEditors
                 _applying = bWas
             End Try
         End Sub
-
-        Friend Overridable Function DoValidate() As Boolean
-            Dim e As New CancelEventArgs
-            OnValidating(e)
-            If e.Cancel Then Return False
-            OnValidated(EventArgs.Empty)
-            Return True
-        End Function
 
         Public Overridable Sub Reset()
             EditValue = Nothing
@@ -946,21 +937,6 @@ Namespace DevExpress.XtraEditors
             Return EditValue
         End Function
 
-        Friend Sub CheckAll()
-            Properties.SyncItemsFromDataSource()
-            For Each it In Properties.Items
-                If it.Enabled Then it.Checked = True
-            Next
-            RefreshEditValue()
-        End Sub
-
-        Friend Sub UnCheckAll()
-            For Each it In Properties.Items
-                it.Checked = False
-            Next
-            RefreshEditValue()
-        End Sub
-
         Protected Overrides Sub ApplyProperties()
             MyBase.ApplyProperties()
             If Not Properties.ReadOnly Then SetTextReadOnly(True)
@@ -1043,7 +1019,6 @@ Namespace DevExpress.XtraEditors
         End Property
 
         Public ReadOnly Property LookAndFeel As New DevExpress.LookAndFeel.UserLookAndFeel
-        Friend Property StyleController As Object
         Friend Property EnterMoveNextControl As Boolean
         Public Property ToolTip As String = ""
 
@@ -1188,10 +1163,6 @@ Namespace DevExpress.XtraEditors
             If Focused AndAlso ShowFocusCues Then ControlPaint.DrawFocusRectangle(e.Graphics, rText)
         End Sub
 
-        Friend Function DoValidate() As Boolean
-            Return True
-        End Function
-
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
             _props.BeginUpdate()
         End Sub
@@ -1209,12 +1180,9 @@ Namespace DevExpress.XtraEditors
         Public Sub EndInit() Implements ISupportInitialize.EndInit
         End Sub
 
-        ''' <summary>The checked items, as the list's CheckedItems returns them.</summary>
+        ''' <summary>A list of checked items (the type the project's functions take).</summary>
         Public Shadows Class CheckedItemCollection
             Inherits List(Of Object)
-            Public Sub New(ByVal items As IEnumerable(Of Object))
-                MyBase.New(items)
-            End Sub
         End Class
 
         Private ReadOnly _items As New CheckedListBoxItemCollection
@@ -1227,12 +1195,6 @@ Namespace DevExpress.XtraEditors
         Public Shadows ReadOnly Property Items As CheckedListBoxItemCollection
             Get
                 Return _items
-            End Get
-        End Property
-
-        Friend Shadows ReadOnly Property CheckedItems As CheckedItemCollection
-            Get
-                Return New CheckedItemCollection(_items.Where(Function(i) i.Checked).Cast(Of Object))
             End Get
         End Property
 
@@ -1264,16 +1226,6 @@ Namespace DevExpress.XtraEditors
         Friend Shadows Function GetItemChecked(ByVal iIndex As Integer) As Boolean
             Return _items(iIndex).Checked
         End Function
-        Friend Sub CheckAll()
-            For i = 0 To _items.Count - 1
-                SetItemChecked(i, True)
-            Next
-        End Sub
-        Friend Sub UnCheckAll()
-            For i = 0 To _items.Count - 1
-                SetItemChecked(i, False)
-            Next
-        End Sub
     End Class
 
     Public Class CheckedListBoxControl
@@ -1298,9 +1250,6 @@ Namespace DevExpress.XtraEditors
                 Return _appearance
             End Get
         End Property
-        Friend ReadOnly Property AppearanceDisabled As New AppearanceObject
-        Friend ReadOnly Property AppearanceHovered As New AppearanceObject
-        Friend ReadOnly Property AppearancePressed As New AppearanceObject
         Public ReadOnly Property ImageOptions As ImageOptions
             Get
                 Return _imageOptions
@@ -1308,7 +1257,6 @@ Namespace DevExpress.XtraEditors
         End Property
         Public ReadOnly Property LookAndFeel As New DevExpress.LookAndFeel.UserLookAndFeel
         Public Property ToolTip As String = ""
-        Friend Property StyleController As Object
 
         Public Property ImageAlignToText As ImageAlignToText
             Get
@@ -1378,9 +1326,6 @@ Namespace DevExpress.XtraEditors
                 Return _appearance
             End Get
         End Property
-        Friend ReadOnly Property AppearanceDisabled As New AppearanceObject
-        Friend ReadOnly Property AppearanceHovered As New AppearanceObject
-        Friend ReadOnly Property AppearancePressed As New AppearanceObject
         Public ReadOnly Property ImageOptions As ImageOptions
             Get
                 Return _imageOptions
@@ -1389,7 +1334,6 @@ Namespace DevExpress.XtraEditors
         Public ReadOnly Property LookAndFeel As New DevExpress.LookAndFeel.UserLookAndFeel
         Friend Property AllowFocus As Boolean = True
         Public Property ToolTip As String = ""
-        Friend Property StyleController As Object
         Public Property ImageLocation As ImageLocation
             Get
                 Return _imageOptions.Location
@@ -1493,7 +1437,6 @@ Namespace DevExpress.XtraEditors
             End Get
         End Property
         Public ReadOnly Property LookAndFeel As New DevExpress.LookAndFeel.UserLookAndFeel
-        Friend Property HtmlText As String
     End Class
 
     ''' <summary>A progress bar; Position is its value, Properties its range and step.</summary>

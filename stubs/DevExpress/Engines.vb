@@ -143,15 +143,6 @@ Namespace DevExpress.XtraRichEdit
     ''' <summary>A rich text editor over a RichTextBox: RTF and plain text documents.</summary>
     Public Class RichEditControl
         Inherits RichTextBox
-        Friend Property HtmlText As String
-            Get
-                Return Net.WebUtility.HtmlEncode(Text)
-            End Get
-            Set(value As String)
-                Text = System.Text.RegularExpressions.Regex.Replace(If(value, ""), "<[^>]+>", "")
-            End Set
-        End Property
-        Friend Property ActiveViewType As Integer
 
         Public Sub SaveDocument(ByVal stream As IO.Stream, ByVal eFormat As DocumentFormat)
             If eFormat = DocumentFormat.PlainText Then
@@ -507,7 +498,6 @@ Namespace DevExpress.XtraScheduler
         Public ReadOnly Property OptionsView As New SchedulerOptionsView
         Public ReadOnly Property Views As New SchedulerViewRepository
         Public Property Start As DateTime = DateTime.Today
-        Friend Property ActiveViewType As Integer
         Public Sub BeginUpdate()
             SuspendLayout()
         End Sub

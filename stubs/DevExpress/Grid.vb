@@ -452,20 +452,13 @@ Namespace DevExpress.XtraGrid.Columns
             End Set
         End Property
         Public Property AllowSort As DefaultBoolean = DefaultBoolean.Default
-        Friend Property AllowMove As Boolean = True
-        Friend Property AllowSize As Boolean = True
         Public Property AllowGroup As DefaultBoolean = DefaultBoolean.Default
         Public Property FixedWidth As Boolean
         Public Property ShowCaption As Boolean = True
         Public Property ShowInCustomizationForm As Boolean = True
         Public Property TabStop As Boolean = True
-        Friend Property AllowIncrementalSearch As Boolean = True
         ''' <summary>False keeps the column out of exported output.</summary>
         Public Property Printable As Boolean = True
-    End Class
-
-    Friend Class OptionsColumnFilter
-        Public Property AllowFilter As Boolean = True
     End Class
 
     ''' <summary>A column of a grid view: FieldName in the data source, Caption, width, visibility, editor and format.</summary>
@@ -499,14 +492,10 @@ Namespace DevExpress.XtraGrid.Columns
         Public Property MaxWidth As Integer
         Public Property GroupIndex As Integer = -1
         Public Property GroupInterval As DevExpress.XtraGrid.ColumnGroupInterval
-        Friend Property SortIndex As Integer = -1
-        Friend Property UnboundType As DevExpress.Data.UnboundColumnType
         Public Property Fixed As FixedStyle
         Public Property ImageOptions As New ImageOptions
-        Friend Property ShowButtonMode As Integer
         Public ReadOnly Property AppearanceCell As New AppearanceObject
         Public ReadOnly Property AppearanceHeader As New AppearanceObject
-        Friend ReadOnly Property OptionsFilter As New OptionsColumnFilter
         Public ReadOnly Property Summary As New GridGroupSummaryItemCollection
 
         Public Property FieldName As String
@@ -642,9 +631,6 @@ Namespace DevExpress.XtraGrid.Columns
         End Property
         Public Function ColumnByFieldName(ByVal sFieldName As String) As GridColumn
             Return Me.FirstOrDefault(Function(c) String.Equals(c.FieldName, sFieldName, StringComparison.OrdinalIgnoreCase))
-        End Function
-        Friend Function ColumnByName(ByVal sName As String) As GridColumn
-            Return Me.FirstOrDefault(Function(c) String.Equals(c.Name, sName, StringComparison.OrdinalIgnoreCase))
         End Function
         Public Sub AddRange(ByVal cols As GridColumn())
             _view.BeginUpdate()

@@ -64,7 +64,6 @@ Namespace DevExpress.XtraGrid.Views.Base
         Private _grid As GridControl
         Public Property Name As String = ""
         Public Property Tag As Object
-        Friend Property ViewCaption As String = ""
         Public ReadOnly Property Appearance As New GridViewAppearances
         Public ReadOnly Property PaintAppearance As New GridViewAppearances
         Public Event DataSourceChanged As EventHandler
@@ -202,13 +201,11 @@ Namespace DevExpress.XtraGrid.Views.Base
         Public Property FocusLeaveOnTab As Boolean
         Friend Property AutoPopulateColumns As Boolean = True
         Friend Property EditorShowMode As DevExpress.Utils.EditorShowMode
-        Friend Property AllowIncrementalSearch As Boolean
     End Class
 
     Public Class ColumnViewOptionsView
         Friend Owner As ColumnView
         Public Property ShowFilterPanelMode As ShowFilterPanelMode
-        Friend Property AnimationType As Integer
     End Class
 
     Public Class ColumnViewOptionsSelection
@@ -224,12 +221,7 @@ Namespace DevExpress.XtraGrid.Views.Base
         End Property
         Public Property EnableAppearanceFocusedCell As Boolean = True
         Public Property EnableAppearanceFocusedRow As Boolean = True
-        Friend Property InvertSelection As Boolean
-        Friend Property UseIndicatorForSelection As Boolean = True
         Public Property MultiSelectMode As GridMultiSelectMode
-    End Class
-
-    Friend Class ColumnViewOptionsFilter
     End Class
 
     ''' <summary>A view with columns over the rows of the data source.</summary>
@@ -289,7 +281,6 @@ Namespace DevExpress.XtraGrid.Views.Base
                 Return _optionsSelection
             End Get
         End Property
-        Friend ReadOnly Property OptionsFilter As New ColumnViewOptionsFilter
         Public Property ActiveFilterEnabled As Boolean = True
         Public ReadOnly Property VisibleColumns As List(Of GridColumn)
             Get
@@ -393,12 +384,6 @@ Namespace DevExpress.XtraGrid.Views.Base
             If c Is Nothing Then Return Convert.ToString(GetRowCellValue(iRowHandle, sFieldName))
             Return GetRowCellDisplayText(iRowHandle, c)
         End Function
-        Friend Function GetFocusedRowCellDisplayText(ByVal oColumn As GridColumn) As String
-            Return GetRowCellDisplayText(FocusedRowHandle, oColumn)
-        End Function
-        Friend Function GetFocusedRowCellDisplayText(ByVal sFieldName As String) As String
-            Return GetRowCellDisplayText(FocusedRowHandle, sFieldName)
-        End Function
 
         Friend Function DisplayText(ByVal iRowHandle As Integer, ByVal oColumn As GridColumn, ByVal oValue As Object) As String
             Dim s As String
@@ -459,12 +444,6 @@ Namespace DevExpress.XtraGrid.Views.Base
         Friend Sub SetRowCellValue(ByVal iRowHandle As Integer, ByVal oColumn As GridColumn, ByVal oValue As Object)
             If oColumn Is Nothing Then Exit Sub
             SetRowCellValue(iRowHandle, oColumn.FieldName, oValue)
-        End Sub
-        Friend Sub SetFocusedRowCellValue(ByVal sFieldName As String, ByVal oValue As Object)
-            SetRowCellValue(FocusedRowHandle, sFieldName, oValue)
-        End Sub
-        Friend Sub SetFocusedRowCellValue(ByVal oColumn As GridColumn, ByVal oValue As Object)
-            SetRowCellValue(FocusedRowHandle, oColumn, oValue)
         End Sub
 
         ''' <summary>Takes the row out of the data source.</summary>
@@ -633,11 +612,6 @@ Namespace DevExpress.XtraGrid.Views.Base
                 g.EndEdit()
             End If
         End Sub
-        Friend Function PostEditor() As Boolean
-            Dim g = InnerGrid
-            If g IsNot Nothing AndAlso g.IsCurrentCellDirty Then Return g.CommitEdit(DataGridViewDataErrorContexts.Commit)
-            Return True
-        End Function
 #End Region
 
 #Region "columns on the DataGridView"
@@ -1258,13 +1232,6 @@ Namespace DevExpress.XtraGrid.Views.Grid
         Bottom = 2
     End Enum
 
-    Friend Enum DrawFocusRectStyle
-        None = 0
-        CellFocus = 1
-        RowFocus = 2
-        RowFullFocus = 3
-    End Enum
-
     Public Class GridOptionsView
         Inherits Base.ColumnViewOptionsView
         Private _indicator As Boolean = True, _headers As Boolean = True, _autoWidth As Boolean = True
@@ -1293,14 +1260,10 @@ Namespace DevExpress.XtraGrid.Views.Grid
                 _autoWidth = value : Owner?.ColumnsChanged()
             End Set
         End Property
-        Friend Property ShowAutoFilterRow As Boolean
         Public Property ShowFooter As Boolean
-        Friend Property EnableAppearanceEvenRow As Boolean
-        Friend Property EnableAppearanceOddRow As Boolean
         Friend Property NewItemRowPosition As NewItemRowPosition
         Public Property GroupFooterShowMode As GroupFooterShowMode
         Friend Property ShowPreview As Boolean
-        Friend Property ShowButtonMode As Integer
     End Class
 
     Public Class GridOptionsCustomization
@@ -1311,7 +1274,6 @@ Namespace DevExpress.XtraGrid.Views.Grid
         Public Property AllowColumnMoving As Boolean = True
         Public Property AllowColumnResizing As Boolean = True
         Public Property AllowRowSizing As Boolean
-        Friend Property AllowBandMoving As Boolean = True
     End Class
 
     Public Class GridOptionsNavigation
@@ -1320,14 +1282,10 @@ Namespace DevExpress.XtraGrid.Views.Grid
     End Class
 
     Public Class GridOptionsMenu
-        Friend Property EnableColumnMenu As Boolean = True
-        Friend Property EnableFooterMenu As Boolean = True
-        Friend Property ShowAutoFilterRowItem As Boolean = True
         Public Property ShowGroupSummaryEditorItem As Boolean
     End Class
 
     Public Class GridOptionsPrint
-        Friend Property AutoWidth As Boolean = True
         Public Property PrintFooter As Boolean = True
         Public Property ExpandAllDetails As Boolean
         Public Property PrintDetails As Boolean
@@ -1336,15 +1294,9 @@ Namespace DevExpress.XtraGrid.Views.Grid
     Public Class GridViewAppearances
         Public ReadOnly Property HeaderPanel As New AppearanceObject
         Public ReadOnly Property Row As New AppearanceObject
-        Friend ReadOnly Property EvenRow As New AppearanceObject
-        Friend ReadOnly Property OddRow As New AppearanceObject
-        Friend ReadOnly Property FocusedRow As New AppearanceObject
-        Friend ReadOnly Property FocusedCell As New AppearanceObject
         Public ReadOnly Property SelectedRow As New AppearanceObject
-        Friend ReadOnly Property HideSelectionRow As New AppearanceObject
         Public ReadOnly Property Empty As New AppearanceObject
         Public ReadOnly Property Preview As New AppearanceObject
-        Friend ReadOnly Property ViewCaption As New AppearanceObject
     End Class
 
     Public Class RowStyleEventArgs
@@ -1398,7 +1350,6 @@ Namespace DevExpress.XtraGrid.Views.Grid
         Public ReadOnly Property GroupSummary As New GridGroupSummaryItemCollection
         Public Property ColumnPanelRowHeight As Integer = -1
         Public Property RowHeight As Integer = -1
-        Friend Property FocusRectStyle As DrawFocusRectStyle
 
         Protected Overrides Sub ApplyViewOptions(g As DataGridView)
             MyBase.ApplyViewOptions(g)
@@ -1500,11 +1451,6 @@ Namespace DevExpress.XtraGrid.Views.Grid.ViewInfo
         Public Property Column As GridColumn
         Friend Property HitTest As GridHitTest
         Friend Property HitPoint As Point
-        Friend ReadOnly Property InRow As Boolean
-            Get
-                Return HitTest = GridHitTest.RowCell OrElse HitTest = GridHitTest.RowIndicator OrElse HitTest = GridHitTest.Row
-            End Get
-        End Property
         Public ReadOnly Property InRowCell As Boolean
             Get
                 Return HitTest = GridHitTest.RowCell

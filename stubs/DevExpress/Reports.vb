@@ -71,8 +71,6 @@ Namespace DevExpress.XtraReports.UI
         Public Property Font As Font
         Public Property ForeColor As Color = Color.Black
         Public Property BackColor As Color = Color.Transparent
-        Friend Property BorderColor As Color = Color.Black
-        Friend Property BorderWidth As Single = 1
         Public Property Borders As BorderSide
         Public Property Padding As New DevExpress.XtraPrinting.PaddingInfo
         Public Property TextAlignment As TextAlignment = TextAlignment.TopLeft
@@ -157,12 +155,10 @@ Namespace DevExpress.XtraReports.UI
         Public Property UseFont As Boolean = True
         Public Property UseBackColor As Boolean = True
         Public Property UseForeColor As Boolean = True
-        Friend Property UseBorderColor As Boolean = True
     End Class
 
     Public Class XRLabel
         Inherits XRControl
-        Friend Property AutoWidth As Boolean
         Public Property Angle As Single
         Public ReadOnly Property Summary As New XRSummary
     End Class
@@ -518,10 +514,6 @@ Namespace DevExpress.XtraReports.UI
         End Sub
         Public Sub LoadLayout(ByVal stream As IO.Stream)
         End Sub
-        Friend Sub SaveLayout(ByVal sPath As String)
-        End Sub
-        Friend Sub SaveLayout(ByVal stream As IO.Stream)
-        End Sub
         Public Shared Function FromStream(ByVal stream As IO.Stream, ByVal bLoadState As Boolean) As XtraReport
             Return New XtraReport
         End Function
@@ -562,7 +554,6 @@ Namespace DevExpress.XtraReports.UI
                 Return PreviewForm
             End Get
         End Property
-        Friend Property AutoShowParametersPanel As Boolean = True
         Public Property PrinterSettings As New Printing.PrinterSettings
 
         Public Sub Print()

@@ -17,13 +17,6 @@ Namespace DevExpress.XtraEditors.Mask
         TimeSpan = 8
     End Enum
 
-    Friend Enum AutoCompleteType
-        [Default] = 0
-        None = 1
-        Strong = 2
-        Optimistic = 3
-    End Enum
-
     ''' <summary>Input mask of a text editor: a Numeric mask lets only numbers be typed, the other kinds are held.</summary>
     Public Class MaskProperties
         Public Event Changed As EventHandler
@@ -47,7 +40,6 @@ Namespace DevExpress.XtraEditors.Mask
         End Property
         Public Property UseMaskAsDisplayFormat As Boolean
         Public Property PlaceHolder As Char = "_"c
-        Friend Property AutoComplete As AutoCompleteType
         Public Property Culture As Globalization.CultureInfo
 
         ''' <summary>True when the typed character may stand in the text under this mask.</summary>
@@ -171,7 +163,6 @@ Namespace DevExpress.XtraEditors.Controls
                 _style = value : RaiseEvent Changed(Me, EventArgs.Empty)
             End Set
         End Property
-        Friend Property SvgImageSize As Size
         Friend ReadOnly Property IsRadio As Boolean
             Get
                 Return _style = CheckBoxStyle.Radio OrElse _style = CheckBoxStyle.SvgRadio1 OrElse _style = CheckBoxStyle.SvgRadio2 OrElse _style = CheckBoxStyle.SvgRadioButton1
@@ -578,7 +569,6 @@ Namespace DevExpress.XtraEditors.Repository
         Public Property ExportMode As Integer
         Public ReadOnly Property DisplayFormat As New FormatInfo
         Public ReadOnly Property EditFormat As New FormatInfo
-        Friend ReadOnly Property AppearanceDisabled As New AppearanceObject
         Public ReadOnly Property LookAndFeel As New DevExpress.LookAndFeel.UserLookAndFeel
         Friend Property OwnerEdit As Control
 
@@ -784,7 +774,6 @@ Namespace DevExpress.XtraEditors.Repository
         End Property
         Public Property DropDownRows As Integer = 7
         Public Property Sorted As Boolean
-        Friend Property AutoComplete As Boolean = True
         Friend Sub RaiseSelectedIndexChanged(ByVal sender As Object)
             RaiseEvent SelectedIndexChanged(sender, EventArgs.Empty)
         End Sub

@@ -59,12 +59,9 @@ Namespace DevExpress.XtraTab
         Public ReadOnly Property Header As New AppearanceObject
     End Class
 
-    ''' <summary>A tab page; PageVisible False takes it out of its tab control until it is shown again.</summary>
+    ''' <summary>A tab page of an XtraTabControl.</summary>
     Public Class XtraTabPage
         Inherits TabPage
-        Private _pageVisible As Boolean = True
-        Private _owner As TabControl
-        Private _index As Integer
 
         Public Sub New()
         End Sub
@@ -76,29 +73,9 @@ Namespace DevExpress.XtraTab
         Public ReadOnly Property ImageOptions As New ImageOptions
         Public Property Tooltip As String
 
-        Friend Property PageVisible As Boolean
-            Get
-                Return _pageVisible
-            End Get
-            Set(value As Boolean)
-                If value = _pageVisible Then Exit Property
-                If Not value Then
-                    _owner = TryCast(Parent, TabControl)
-                    If _owner IsNot Nothing Then
-                        _index = _owner.TabPages.IndexOf(Me)
-                        _owner.TabPages.Remove(Me)
-                    End If
-                ElseIf _owner IsNot Nothing AndAlso Not _owner.TabPages.Contains(Me) Then
-                    _owner.TabPages.Insert(Math.Min(_index, _owner.TabPages.Count), Me)
-                End If
-                _pageVisible = value
-                If TypeOf _owner Is XtraTabControl Then CType(_owner, XtraTabControl).SyncSelection()
-            End Set
-        End Property
-
         Public ReadOnly Property TabControl As XtraTabControl
             Get
-                Return TryCast(If(Parent, _owner), XtraTabControl)
+                Return TryCast(Parent, XtraTabControl)
             End Get
         End Property
     End Class

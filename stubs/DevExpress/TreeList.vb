@@ -42,11 +42,6 @@ Namespace DevExpress.XtraTreeList
         Public Property Node As TreeListNode
         Public Property Column As TreeListColumn
         Friend Property MousePoint As Point
-        Friend ReadOnly Property InRow As Boolean
-            Get
-                Return Node IsNot Nothing
-            End Get
-        End Property
         Public ReadOnly Property InRowCell As Boolean
             Get
                 Return HitInfoType = HitInfoType.Cell
@@ -145,13 +140,7 @@ Namespace DevExpress.XtraTreeList
         Public Property RootCheckBoxStyle As NodeCheckBoxStyle
         Public Property ShowColumns As Boolean = True
         Public Property ShowIndicator As Boolean = True
-        Friend Property AutoWidth As Boolean = True
-        Friend Property ShowAutoFilterRow As Boolean
-        Friend Property EnableAppearanceEvenRow As Boolean
-        Friend Property EnableAppearanceOddRow As Boolean
-        Friend Property FocusRectStyle As Integer
         Public Property ShowFilterPanelMode As Integer
-        Friend Property AnimationType As Integer
     End Class
 
     Public Class TreeListOptionsBehavior
@@ -175,16 +164,11 @@ Namespace DevExpress.XtraTreeList
         Public Property MultiSelect As Boolean
         Public Property EnableAppearanceFocusedCell As Boolean = True
         Public Property EnableAppearanceFocusedRow As Boolean = True
-        Friend Property InvertSelection As Boolean
-        Friend Property UseIndicatorForSelection As Boolean
         Public Property MultiSelectMode As Integer
     End Class
 
     Public Class TreeListOptionsMenu
-        Friend Property EnableColumnMenu As Boolean = True
-        Friend Property EnableFooterMenu As Boolean = True
         Public Property ShowExpandCollapseItems As Boolean = True
-        Friend Property ShowAutoFilterRowItem As Boolean = True
     End Class
 
     Public Class TreeListOptionsCustomization
@@ -193,19 +177,13 @@ Namespace DevExpress.XtraTreeList
         Public Property AllowColumnMoving As Boolean = True
         Public Property AllowColumnResizing As Boolean = True
         Public Property AllowQuickHideColumns As Boolean = True
-        Friend Property AllowBandMoving As Boolean = True
     End Class
 
     Public Class TreeListAppearanceCollection
         Public ReadOnly Property Row As New AppearanceObject
-        Friend ReadOnly Property FocusedRow As New AppearanceObject
-        Friend ReadOnly Property FocusedCell As New AppearanceObject
         Public ReadOnly Property SelectedRow As New AppearanceObject
         Public ReadOnly Property HeaderPanel As New AppearanceObject
         Public ReadOnly Property Empty As New AppearanceObject
-        Friend ReadOnly Property EvenRow As New AppearanceObject
-        Friend ReadOnly Property OddRow As New AppearanceObject
-        Friend ReadOnly Property HideSelectionRow As New AppearanceObject
     End Class
 
     ''' <summary>A TreeView that does not toggle a node's check box itself (the TreeList does, with its events).</summary>
@@ -508,17 +486,6 @@ Namespace DevExpress.XtraTreeList
             _syncing -= 1
         End Sub
 
-        Friend Sub CheckAll()
-            For Each n In GetAllNodes()
-                n.CheckState = CheckState.Checked
-            Next
-        End Sub
-        Friend Sub UncheckAll()
-            For Each n In GetAllNodes()
-                n.CheckState = CheckState.Unchecked
-            Next
-        End Sub
-
         Friend Sub SetNodeCheckState(ByVal node As TreeListNode, ByVal eState As CheckState)
             If node IsNot Nothing Then node.CheckState = eState
         End Sub
@@ -561,8 +528,6 @@ Namespace DevExpress.XtraTreeList
             LoadFromDataSource()
         End Sub
         Public Sub ForceInitialize()
-        End Sub
-        Friend Sub PostEditor()
         End Sub
         Public Sub CloseEditor()
         End Sub
@@ -709,8 +674,6 @@ Namespace DevExpress.XtraTreeList.Columns
         Public Property [ReadOnly] As Boolean
         Friend Property AllowFocus As Boolean = True
         Public Property AllowSort As Boolean = True
-        Friend Property AllowMove As Boolean = True
-        Friend Property AllowSize As Boolean = True
         Public Property FixedWidth As Boolean
         Public Property ShowInCustomizationForm As Boolean = True
     End Class
@@ -729,8 +692,6 @@ Namespace DevExpress.XtraTreeList.Columns
         Public Property Tag As Object
         Public Property ColumnEdit As DevExpress.XtraEditors.Repository.RepositoryItem
         Public Property SortOrder As DevExpress.Data.ColumnSortOrder
-        Friend Property SortIndex As Integer = -1
-        Friend Property UnboundType As DevExpress.Data.UnboundColumnType
         Public ReadOnly Property OptionsColumn As New TreeListOptionsColumn
         Public ReadOnly Property AppearanceCell As New AppearanceObject
         Public ReadOnly Property AppearanceHeader As New AppearanceObject
@@ -793,9 +754,6 @@ Namespace DevExpress.XtraTreeList.Columns
         End Property
         Public Function ColumnByFieldName(ByVal sFieldName As String) As TreeListColumn
             Return Me.FirstOrDefault(Function(c) String.Equals(c.FieldName, sFieldName, StringComparison.OrdinalIgnoreCase))
-        End Function
-        Friend Function ColumnByName(ByVal sName As String) As TreeListColumn
-            Return Me.FirstOrDefault(Function(c) String.Equals(c.Name, sName, StringComparison.OrdinalIgnoreCase))
         End Function
         Public Overloads Function Add() As TreeListColumn
             Dim c As New TreeListColumn
@@ -912,16 +870,6 @@ Namespace DevExpress.XtraTreeList.Nodes
         Public ReadOnly Property Index As Integer
             Get
                 Return If(_owner Is Nothing, -1, _owner.IndexOf(Me))
-            End Get
-        End Property
-        Friend ReadOnly Property FirstNode As TreeListNode
-            Get
-                Return If(_nodes.Count > 0, _nodes(0), Nothing)
-            End Get
-        End Property
-        Friend ReadOnly Property LastNode As TreeListNode
-            Get
-                Return If(_nodes.Count > 0, _nodes(_nodes.Count - 1), Nothing)
             End Get
         End Property
         Public Property Tag As Object
@@ -1159,16 +1107,6 @@ Namespace DevExpress.XtraTreeList.Nodes
         Default Public ReadOnly Property Item(ByVal index As Integer) As TreeListNode
             Get
                 Return _list(index)
-            End Get
-        End Property
-        Friend ReadOnly Property FirstNode As TreeListNode
-            Get
-                Return If(_list.Count > 0, _list(0), Nothing)
-            End Get
-        End Property
-        Friend ReadOnly Property LastNode As TreeListNode
-            Get
-                Return If(_list.Count > 0, _list(_list.Count - 1), Nothing)
             End Get
         End Property
         Public Function IndexOf(ByVal node As TreeListNode) As Integer

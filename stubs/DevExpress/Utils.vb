@@ -150,7 +150,7 @@ Namespace DevExpress.Utils
 
     Public Class AppearanceOptions
         Friend Owner As AppearanceObject
-        Private _font, _back, _fore, _text, _border, _image As Boolean
+        Private _font, _back, _fore, _text As Boolean
         Public Property UseFont As Boolean
             Get
                 Return _font
@@ -183,14 +183,6 @@ Namespace DevExpress.Utils
                 _text = value : Notify()
             End Set
         End Property
-        Friend Property UseBorderColor As Boolean
-            Get
-                Return _border
-            End Get
-            Set(value As Boolean)
-                _border = value : Notify()
-            End Set
-        End Property
         Private Sub Notify()
             If Owner IsNot Nothing Then Owner.RaiseChanged()
         End Sub
@@ -198,7 +190,7 @@ Namespace DevExpress.Utils
 
     ''' <summary>Colours, font and text options of a control or of a part of it; Changed tells the owner to apply them.</summary>
     Public Class AppearanceObject
-        Private _back As Color = Color.Empty, _back2 As Color = Color.Empty, _fore As Color = Color.Empty, _border As Color = Color.Empty
+        Private _back As Color = Color.Empty, _back2 As Color = Color.Empty, _fore As Color = Color.Empty
         Private _font As Font
         Private _options As New AppearanceOptions
         Private _text As New TextOptions
@@ -224,14 +216,6 @@ Namespace DevExpress.Utils
             End Get
             Set(value As Color)
                 _fore = value : _options.UseForeColor = Not value.IsEmpty
-            End Set
-        End Property
-        Friend Property BorderColor As Color
-            Get
-                Return _border
-            End Get
-            Set(value As Color)
-                _border = value : _options.UseBorderColor = Not value.IsEmpty
             End Set
         End Property
         Public Property Font As Font
@@ -271,7 +255,7 @@ Namespace DevExpress.Utils
             RaiseChanged()
         End Sub
         Public Sub Reset()
-            _back = Color.Empty : _back2 = Color.Empty : _fore = Color.Empty : _border = Color.Empty : _font = Nothing
+            _back = Color.Empty : _back2 = Color.Empty : _fore = Color.Empty : _font = Nothing
             _options = New AppearanceOptions With {.Owner = Me}
             _text = New TextOptions With {.Owner = Me}
             RaiseChanged()
@@ -279,7 +263,7 @@ Namespace DevExpress.Utils
         Public Sub Assign(ByVal source As AppearanceObject)
             If source Is Nothing Then Exit Sub
             BeginUpdate()
-            _back = source._back : _back2 = source._back2 : _fore = source._fore : _border = source._border : _font = source._font
+            _back = source._back : _back2 = source._back2 : _fore = source._fore : _font = source._font
             _options.UseBackColor = source.Options.UseBackColor : _options.UseForeColor = source.Options.UseForeColor
             _options.UseFont = source.Options.UseFont : _options.UseTextOptions = source.Options.UseTextOptions
             _text.HAlignment = source.TextOptions.HAlignment : _text.VAlignment = source.TextOptions.VAlignment
@@ -316,7 +300,6 @@ Namespace DevExpress.Utils
         Public Property ImageList As Object
         Public Property ImageToTextAlignment As DevExpress.XtraEditors.ImageAlignToText
         Public Property Location As DevExpress.XtraEditors.ImageLocation
-        Friend Property SvgImageSize As Size
     End Class
 
     ''' <summary>An indexed list of images (the ImageList of the tree lists and buttons).</summary>
@@ -364,12 +347,6 @@ Namespace DevExpress.Utils
                 If value IsNot Nothing Then _list.ImageStream = value
             End Set
         End Property
-        Friend Sub AddImage(ByVal img As Image)
-            _list.Images.Add(img)
-        End Sub
-        Friend Sub AddImage(ByVal img As Image, ByVal sName As String)
-            _list.Images.Add(sName, img)
-        End Sub
         Public Sub SetKeyName(ByVal iIndex As Integer, ByVal sName As String)
             _list.Images.SetKeyName(iIndex, sName)
         End Sub
@@ -494,16 +471,6 @@ Namespace DevExpress.Data
         None = 0
         Ascending = 1
         Descending = 2
-    End Enum
-
-    Friend Enum UnboundColumnType
-        Bound = 0
-        [Integer] = 1
-        [Decimal] = 2
-        DateTime = 3
-        [String] = 4
-        [Boolean] = 5
-        [Object] = 6
     End Enum
 
 End Namespace
