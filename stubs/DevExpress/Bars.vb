@@ -3,41 +3,8 @@
 
 Namespace DevExpress.XtraBars
 
-    Public Class BarItem
-        Inherits Component
-        Public Property Caption As String = ""
-        Public Property Name As String = ""
-        Public Property Tag As Object
-        Public Property Enabled As Boolean = True
-        Public Property Visibility As BarItemVisibility = BarItemVisibility.Always
-        Friend Event ItemClick As ItemClickEventHandler
-        ''' <summary>Raises ItemClick as a click on the item does.</summary>
-        Public Sub PerformClick()
-            RaiseEvent ItemClick(Me, New ItemClickEventArgs(Me, Nothing))
-        End Sub
-    End Class
-
-    Public Enum BarItemVisibility
-        Always = 0
-        Never = 1
-        OnlyInCustomizing = 2
-        OnlyInRuntime = 3
-    End Enum
-
-    Public Class BarItemLink
-        Public Sub New(ByVal oItem As BarItem)
-            Item = oItem
-        End Sub
-        Public ReadOnly Property Item As BarItem
-    End Class
-
     Public Class ItemClickEventArgs
         Inherits EventArgs
-        Public Sub New(ByVal oItem As BarItem, ByVal oLink As BarItemLink)
-            Item = oItem : Link = oLink
-        End Sub
-        Public ReadOnly Property Item As BarItem
-        Public ReadOnly Property Link As BarItemLink
     End Class
     Public Delegate Sub ItemClickEventHandler(ByVal sender As Object, ByVal e As ItemClickEventArgs)
 
@@ -66,7 +33,6 @@ Namespace DevExpress.XtraBars.Navigation
         Public Property Visible As Boolean = True
         Public Property Enabled As Boolean = True
         Public Property Expanded As Boolean
-        Public Property Hint As String = ""
         Public Property OwnerElement As AccordionControlElement
         Public ReadOnly Property Elements As AccordionControlElementCollection
             Get

@@ -107,9 +107,6 @@ Namespace DevExpress.XtraEditors
         Private _applying As Boolean
         Private _errorText As String = ""
         Private Shared _errors As ErrorProvider
-        Friend Event EditValueChanged As EventHandler
-        Friend Event EditValueChanging As ChangingEventHandler
-        Friend Event CustomDisplayText As CustomDisplayTextEventHandler
 
         Public Sub New()
             _props = CreateRepositoryItem()
@@ -148,26 +145,18 @@ Namespace DevExpress.XtraEditors
             End Set
         End Property
 
-        ''' <summary>Stores the value, shows it as text and raises EditValueChanging/EditValueChanged.</summary>
+        ''' <summary>Stores the value, shows it as text and calls OnEditValueChanged.</summary>
         Friend Sub SetEditValueCore(ByVal value As Object, ByVal bUpdateText As Boolean)
             If SameValue(_editValue, value) Then
                 If bUpdateText Then UpdateDisplayText()
                 Exit Sub
             End If
-            Dim e As New ChangingEventArgs(_editValue, value)
-            RaiseEvent EditValueChanging(Me, e)
-            If e.Cancel Then
-                UpdateDisplayText()
-                Exit Sub
-            End If
-            _editValue = e.NewValue
+            _editValue = value
             If bUpdateText Then UpdateDisplayText()
             OnEditValueChanged()
         End Sub
 
         Protected Overridable Sub OnEditValueChanged()
-            RaiseEvent EditValueChanged(Me, EventArgs.Empty)
-            _props.RaiseEditValueChanged(Me)
         End Sub
 
         ''' <summary>The text shown for a value.</summary>
@@ -184,9 +173,7 @@ Namespace DevExpress.XtraEditors
             Else
                 s = _props.GetDisplayText(value)
             End If
-            Dim e As New CustomDisplayTextEventArgs(value, s)
-            RaiseEvent CustomDisplayText(Me, e)
-            Return e.DisplayText
+            Return s
         End Function
 
         ''' <summary>The value that typed text stands for.</summary>
@@ -311,13 +298,11 @@ Namespace DevExpress.XtraEditors
         End Sub
     End Class
 
-    ''' <summary>A text editor with buttons at its right; a click raises ButtonClick.</summary>
+    ''' <summary>A text editor with buttons at its right; a click calls OnEditorButtonClick.</summary>
     Public Class ButtonEdit
         Inherits TextEdit
         Private ReadOnly _buttonHost As New EditButtonStrip
         Private _buildingButtons As Boolean
-        Friend Event ButtonClick As ButtonPressedEventHandler
-        Friend Event ButtonPressed As ButtonPressedEventHandler
 
         Public Sub New()
             MyBase.New()
@@ -447,9 +432,6 @@ Namespace DevExpress.XtraEditors
 
         Friend Overridable Sub PerformButtonClick(ByVal btn As EditorButton)
             If btn Is Nothing OrElse Not Enabled Then Exit Sub
-            RaiseEvent ButtonPressed(Me, New ButtonPressedEventArgs(btn))
-            RaiseEvent ButtonClick(Me, New ButtonPressedEventArgs(btn))
-            Properties.RaiseButtonClick(Me, btn)
             OnEditorButtonClick(btn)
         End Sub
 
@@ -462,8 +444,6 @@ Namespace DevExpress.XtraEditors
         Inherits ButtonEdit
         Private _dropDown As ToolStripDropDown
         Private _popupControl As Control
-        Public Event Popup As EventHandler
-        Public Event Closed As ClosedEventHandler
 
         Protected Overrides Function CreateRepositoryItem() As RepositoryItem
             Return New RepositoryItemPopupBase
@@ -497,11 +477,7 @@ Namespace DevExpress.XtraEditors
             _dropDown = New ToolStripDropDown With {.Padding = New Padding(0), .AutoClose = True}
             Dim host As New ToolStripControlHost(_popupControl) With {.Margin = New Padding(0), .Padding = New Padding(0), .AutoSize = False, .Size = _popupControl.Size}
             _dropDown.Items.Add(host)
-            AddHandler _dropDown.Closed, Sub(s, ev)
-                                             RaiseEvent Closed(Me, New ClosedEventArgs With {.CloseMode = PopupCloseMode.Normal})
-                                         End Sub
             _dropDown.Show(Me, New Point(0, Height))
-            RaiseEvent Popup(Me, EventArgs.Empty)
             _popupControl.Focus()
         End Sub
 
@@ -540,7 +516,6 @@ Namespace DevExpress.XtraEditors
     Public Class ComboBoxEdit
         Inherits PopupBaseEdit
         Private _selectedIndex As Integer = -1
-        Friend Event SelectedIndexChanged As EventHandler
 
         Protected Overrides Function CreateRepositoryItem() As RepositoryItem
             Return New RepositoryItemComboBox
@@ -572,13 +547,8 @@ Namespace DevExpress.XtraEditors
         End Property
 
         Protected Overrides Sub OnEditValueChanged()
-            Dim iOld = _selectedIndex
             _selectedIndex = FindIndex(EditValue)
             MyBase.OnEditValueChanged()
-            If iOld <> _selectedIndex Then
-                RaiseEvent SelectedIndexChanged(Me, EventArgs.Empty)
-                Properties.RaiseSelectedIndexChanged(Me)
-            End If
         End Sub
 
         Private Function FindIndex(ByVal value As Object) As Integer
@@ -999,8 +969,6 @@ Namespace DevExpress.XtraEditors
 
         Private ReadOnly _props As RepositoryItemCheckEdit
         Private _applying As Boolean
-        Friend Event EditValueChanged As EventHandler
-        Friend Event EditValueChanging As ChangingEventHandler
 
         Public Sub New()
             _props = CreateRepositoryItem()
@@ -1105,10 +1073,6 @@ Namespace DevExpress.XtraEditors
                 RaiseClickOnly(e)
                 Exit Sub
             End If
-            Dim eNew = If(CheckState = CheckState.Checked, CheckState.Unchecked, CheckState.Checked)
-            Dim ce As New ChangingEventArgs(EditValue, eNew)
-            RaiseEvent EditValueChanging(Me, ce)
-            If ce.Cancel Then Exit Sub
             MyBase.OnClick(e)
         End Sub
 
@@ -1131,7 +1095,7 @@ Namespace DevExpress.XtraEditors
             AfterStateChange()
         End Sub
 
-        ''' <summary>Unchecks the sibling radio edits and raises EditValueChanged, once per change of state
+        ''' <summary>Unchecks the sibling radio edits, once per change of state
         ''' (Mono raises only CheckedChanged for some changes, Windows both).</summary>
         Private Sub AfterStateChange()
             If CheckState = _lastState Then Exit Sub
@@ -1142,8 +1106,6 @@ Namespace DevExpress.XtraEditors
                     If ce IsNot Nothing AndAlso ce IsNot Me AndAlso ce.IsRadio AndAlso ce.Properties.RadioGroupIndex = _props.RadioGroupIndex Then ce.Checked = False
                 Next
             End If
-            RaiseEvent EditValueChanged(Me, EventArgs.Empty)
-            _props.RaiseEditValueChanged(Me)
             If IsRadio Then Invalidate()
         End Sub
 
@@ -1444,7 +1406,6 @@ Namespace DevExpress.XtraEditors
         Inherits ProgressBar
         Implements ISupportInitialize
         Private ReadOnly _props As New RepositoryItemProgressBar
-        Friend Event EditValueChanged As EventHandler
 
         Public Sub New()
             _props.OwnerEdit = Me
@@ -1465,10 +1426,7 @@ Namespace DevExpress.XtraEditors
                 Return Value
             End Get
             Set(value As Integer)
-                value = Math.Max(Minimum, Math.Min(Maximum, value))
-                If value = Me.Value Then Exit Property
-                Me.Value = value
-                RaiseEvent EditValueChanged(Me, EventArgs.Empty)
+                Me.Value = Math.Max(Minimum, Math.Min(Maximum, value))
             End Set
         End Property
         Public Property EditValue As Object
@@ -1492,7 +1450,6 @@ Namespace DevExpress.XtraEditors
         Inherits PictureBox
         Implements ISupportInitialize
         Private ReadOnly _props As New RepositoryItemPictureEdit
-        Friend Event EditValueChanged As EventHandler
 
         Public Sub New()
             _props.OwnerEdit = Me
@@ -1530,7 +1487,6 @@ Namespace DevExpress.XtraEditors
                 Else
                     Image = Nothing
                 End If
-                RaiseEvent EditValueChanged(Me, EventArgs.Empty)
             End Set
         End Property
     End Class

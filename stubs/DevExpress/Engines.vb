@@ -14,7 +14,6 @@ Namespace DevExpress.Pdf
             Me.Settings = settings
         End Sub
         Public Property Settings As New Printing.PrinterSettings
-        Public Property Scale As Single = 100
     End Class
 
     Public Class PdfPage

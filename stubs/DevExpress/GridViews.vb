@@ -45,18 +45,6 @@ Namespace DevExpress.XtraGrid.Views.Base
     End Class
     Public Delegate Sub FocusedColumnChangedEventHandler(ByVal sender As Object, ByVal e As FocusedColumnChangedEventArgs)
 
-    Friend Class CustomColumnDisplayTextEventArgs
-        Inherits EventArgs
-        Public Sub New(ByVal iListIndex As Integer, ByVal oColumn As GridColumn, ByVal oValue As Object, ByVal sText As String)
-            ListSourceRowIndex = iListIndex : Column = oColumn : Value = oValue : DisplayText = sText
-        End Sub
-        Friend ReadOnly Property ListSourceRowIndex As Integer
-        Public ReadOnly Property Column As GridColumn
-        Public ReadOnly Property Value As Object
-        Public Property DisplayText As String
-    End Class
-    Friend Delegate Sub CustomColumnDisplayTextEventHandler(ByVal sender As Object, ByVal e As CustomColumnDisplayTextEventArgs)
-
     ''' <summary>The base of the grid views: the owning GridControl and a name.</summary>
     Public Class BaseView
         Inherits Component
@@ -70,12 +58,8 @@ Namespace DevExpress.XtraGrid.Views.Base
         Public Event Click As EventHandler
         Public Event DoubleClick As EventHandler
         Public Event KeyDown As KeyEventHandler
-        Friend Event KeyUp As KeyEventHandler
-        Friend Event KeyPress As KeyPressEventHandler
         Public Event MouseDown As MouseEventHandler
-        Friend Event MouseUp As MouseEventHandler
         Public Event MouseMove As MouseEventHandler
-        Friend Event GotFocus As EventHandler
         Public Event LostFocus As EventHandler
 
         Public Property GridControl As GridControl
@@ -99,12 +83,8 @@ Namespace DevExpress.XtraGrid.Views.Base
             AddHandler g.Click, AddressOf Grid_Click
             AddHandler g.DoubleClick, AddressOf Grid_DoubleClick
             AddHandler g.KeyDown, AddressOf Grid_KeyDown
-            AddHandler g.KeyUp, AddressOf Grid_KeyUp
-            AddHandler g.KeyPress, AddressOf Grid_KeyPress
             AddHandler g.MouseDown, AddressOf Grid_MouseDown
-            AddHandler g.MouseUp, AddressOf Grid_MouseUp
             AddHandler g.MouseMove, AddressOf Grid_MouseMove
-            AddHandler g.GotFocus, AddressOf Grid_GotFocus
             AddHandler g.LostFocus, AddressOf Grid_LostFocus
         End Sub
         Friend Overridable Sub Detach()
@@ -113,12 +93,8 @@ Namespace DevExpress.XtraGrid.Views.Base
             RemoveHandler g.Click, AddressOf Grid_Click
             RemoveHandler g.DoubleClick, AddressOf Grid_DoubleClick
             RemoveHandler g.KeyDown, AddressOf Grid_KeyDown
-            RemoveHandler g.KeyUp, AddressOf Grid_KeyUp
-            RemoveHandler g.KeyPress, AddressOf Grid_KeyPress
             RemoveHandler g.MouseDown, AddressOf Grid_MouseDown
-            RemoveHandler g.MouseUp, AddressOf Grid_MouseUp
             RemoveHandler g.MouseMove, AddressOf Grid_MouseMove
-            RemoveHandler g.GotFocus, AddressOf Grid_GotFocus
             RemoveHandler g.LostFocus, AddressOf Grid_LostFocus
         End Sub
         Private Sub Grid_Click(sender As Object, e As EventArgs)
@@ -130,23 +106,11 @@ Namespace DevExpress.XtraGrid.Views.Base
         Private Sub Grid_KeyDown(sender As Object, e As KeyEventArgs)
             RaiseEvent KeyDown(Me, e)
         End Sub
-        Private Sub Grid_KeyUp(sender As Object, e As KeyEventArgs)
-            RaiseEvent KeyUp(Me, e)
-        End Sub
-        Private Sub Grid_KeyPress(sender As Object, e As KeyPressEventArgs)
-            RaiseEvent KeyPress(Me, e)
-        End Sub
         Private Sub Grid_MouseDown(sender As Object, e As MouseEventArgs)
             RaiseEvent MouseDown(Me, e)
         End Sub
-        Private Sub Grid_MouseUp(sender As Object, e As MouseEventArgs)
-            RaiseEvent MouseUp(Me, e)
-        End Sub
         Private Sub Grid_MouseMove(sender As Object, e As MouseEventArgs)
             RaiseEvent MouseMove(Me, e)
-        End Sub
-        Private Sub Grid_GotFocus(sender As Object, e As EventArgs)
-            RaiseEvent GotFocus(Me, e)
         End Sub
         Private Sub Grid_LostFocus(sender As Object, e As EventArgs)
             RaiseEvent LostFocus(Me, e)
@@ -200,7 +164,6 @@ Namespace DevExpress.XtraGrid.Views.Base
         End Property
         Public Property FocusLeaveOnTab As Boolean
         Friend Property AutoPopulateColumns As Boolean = True
-        Friend Property EditorShowMode As DevExpress.Utils.EditorShowMode
     End Class
 
     Public Class ColumnViewOptionsView
@@ -245,8 +208,6 @@ Namespace DevExpress.XtraGrid.Views.Base
         Public Event FocusedRowChanged As FocusedRowChangedEventHandler
         Public Event FocusedColumnChanged As FocusedColumnChangedEventHandler
         Public Event ShownEditor As EventHandler
-        Friend Event CustomColumnDisplayText As CustomColumnDisplayTextEventHandler
-        Friend Event SelectionChanged As EventHandler
 
         Public Sub New()
             _columns = New GridColumnCollection(Me)
@@ -392,9 +353,7 @@ Namespace DevExpress.XtraGrid.Views.Base
             Else
                 s = oColumn.DisplayFormat.GetDisplayText(oValue)
             End If
-            Dim e As New CustomColumnDisplayTextEventArgs(GetDataSourceRowIndex(iRowHandle), oColumn, oValue, s)
-            RaiseEvent CustomColumnDisplayText(Me, e)
-            Return e.DisplayText
+            Return s
         End Function
 
         Private ReadOnly _unbound As New Dictionary(Of Object, Dictionary(Of String, Object))
@@ -541,12 +500,6 @@ Namespace DevExpress.XtraGrid.Views.Base
             Return TryCast(g.Columns(iIndex).Tag, GridColumn)
         End Function
 
-        Public Sub MoveFirst()
-            FocusedRowHandle = 0
-        End Sub
-        Public Sub MoveLast()
-            FocusedRowHandle = RowCount - 1
-        End Sub
         Public Sub MoveNext()
             If _focusedRow < RowCount - 1 Then FocusedRowHandle = _focusedRow + 1
         End Sub
@@ -646,7 +599,6 @@ Namespace DevExpress.XtraGrid.Views.Base
             AddHandler g.EditingControlShowing, AddressOf Grid_EditingControlShowing
             AddHandler g.CellEndEdit, AddressOf Grid_CellEndEdit
             AddHandler g.CellFormatting, AddressOf Grid_CellFormatting
-            AddHandler g.SelectionChanged, AddressOf Grid_SelectionChanged
             AddHandler g.Sorted, AddressOf Grid_Sorted
             AddHandler g.DataBindingComplete, AddressOf Grid_DataBindingComplete
             AddHandler g.CellParsing, AddressOf Grid_CellParsing
@@ -664,7 +616,6 @@ Namespace DevExpress.XtraGrid.Views.Base
                 RemoveHandler g.EditingControlShowing, AddressOf Grid_EditingControlShowing
                 RemoveHandler g.CellEndEdit, AddressOf Grid_CellEndEdit
                 RemoveHandler g.CellFormatting, AddressOf Grid_CellFormatting
-                RemoveHandler g.SelectionChanged, AddressOf Grid_SelectionChanged
                 RemoveHandler g.Sorted, AddressOf Grid_Sorted
                 RemoveHandler g.DataBindingComplete, AddressOf Grid_DataBindingComplete
                 RemoveHandler g.CellParsing, AddressOf Grid_CellParsing
@@ -839,11 +790,6 @@ Namespace DevExpress.XtraGrid.Views.Base
                               Select(Function(s) "[" & s.Column.FieldName & "]" & If(s.SortOrder = DevExpress.Data.ColumnSortOrder.Descending, " DESC", " ASC"))
             Dim sSort = String.Join(", ", parts)
             If sSort <> "" AndAlso dv.Sort <> sSort Then dv.Sort = sSort
-        End Sub
-        Public Sub ClearSorting()
-            _sortInfo.Clear()
-            Dim dv = TryCast(GetList(), DataView)
-            If dv IsNot Nothing Then dv.Sort = ""
         End Sub
         Public Sub BeginSort()
             BeginUpdate()
@@ -1108,7 +1054,6 @@ Namespace DevExpress.XtraGrid.Views.Base
                 _editStartValue = v
             End If
             If TypeOf g.Columns(e.ColumnIndex) Is DataGridViewCheckBoxColumn Then RaiseCheckedChangedIfMissed(col, v)
-            col.ColumnEdit?.RaiseEditValueChanged(Me)
             RaiseEvent CellValueChanged(Me, New CellValueChangedEventArgs(e.RowIndex, col, v))
         End Sub
 
@@ -1141,15 +1086,10 @@ Namespace DevExpress.XtraGrid.Views.Base
             If col Is Nothing OrElse col.ColumnEdit Is Nothing Then Exit Sub
             Dim ri = TryCast(col.ColumnEdit, RepositoryItemTextEdit)
             If ri IsNot Nothing AndAlso Not ri.Mask.AllowsChar(e.KeyChar) Then e.Handled = True
-            col.ColumnEdit.RaiseKeyPress(sender, e)
         End Sub
 
         Private Sub Grid_CellEndEdit(sender As Object, e As DataGridViewCellEventArgs)
             _inEdit = False
-        End Sub
-
-        Private Sub Grid_SelectionChanged(sender As Object, e As EventArgs)
-            RaiseEvent SelectionChanged(Me, EventArgs.Empty)
         End Sub
 
         Private Sub Grid_Sorted(sender As Object, e As EventArgs)
@@ -1168,7 +1108,7 @@ Namespace DevExpress.XtraGrid.Views.Base
                 If v IsNot Nothing Then e.Value = v
             End If
             If TypeOf g.Columns(e.ColumnIndex) Is DataGridViewTextBoxColumn Then
-                Dim bCustom = col.DisplayFormat.FormatString.Contains("{") OrElse HasCustomDisplayText
+                Dim bCustom = col.DisplayFormat.FormatString.Contains("{")
                 If bCustom Then
                     e.Value = DisplayText(e.RowIndex, col, GetRowCellValue(e.RowIndex, col))
                     e.FormattingApplied = True
@@ -1189,27 +1129,11 @@ Namespace DevExpress.XtraGrid.Views.Base
             End If
         End Sub
 
-        Private ReadOnly Property HasCustomDisplayText As Boolean
-            Get
-                Return CustomColumnDisplayTextEvent IsNot Nothing
-            End Get
-        End Property
-
         Protected Overridable Sub OnRowCellStyle(ByVal iRow As Integer, ByVal col As GridColumn, ByVal oValue As Object, ByVal app As AppearanceObject)
         End Sub
 #End Region
     End Class
 
-End Namespace
-
-Namespace DevExpress.Utils
-    Friend Enum EditorShowMode
-        [Default] = 0
-        MouseDown = 1
-        MouseUp = 2
-        Click = 3
-        MouseDownFocused = 4
-    End Enum
 End Namespace
 
 Namespace DevExpress.XtraGrid.Views.Grid
@@ -1310,24 +1234,11 @@ Namespace DevExpress.XtraGrid.Views.Grid
     End Class
     Public Delegate Sub RowStyleEventHandler(ByVal sender As Object, ByVal e As RowStyleEventArgs)
 
-    Friend Class RowCellClickEventArgs
-        Inherits MouseEventArgs
-        Public Sub New(ByVal e As MouseEventArgs, ByVal iRowHandle As Integer, ByVal oColumn As GridColumn)
-            MyBase.New(e.Button, e.Clicks, e.X, e.Y, e.Delta)
-            RowHandle = iRowHandle : Column = oColumn
-        End Sub
-        Public ReadOnly Property RowHandle As Integer
-        Public ReadOnly Property Column As GridColumn
-        Public Property Handled As Boolean
-    End Class
-    Friend Delegate Sub RowCellClickEventHandler(ByVal sender As Object, ByVal e As RowCellClickEventArgs)
-
     ''' <summary>The table view of a GridControl.</summary>
     Public Class GridView
         Inherits Base.ColumnView
         Private ReadOnly _optionsView As New GridOptionsView
         Public Event RowStyle As RowStyleEventHandler
-        Friend Event RowCellClick As RowCellClickEventHandler
 
         Public Sub New()
             MyBase.New()
@@ -1372,23 +1283,6 @@ Namespace DevExpress.XtraGrid.Views.Grid
             End If
             If Appearance.HeaderPanel.Options.UseFont Then g.ColumnHeadersDefaultCellStyle.Font = Appearance.HeaderPanel.Font
             If Appearance.Row.Options.UseFont Then g.DefaultCellStyle.Font = Appearance.Row.Font
-        End Sub
-
-        Friend Overrides Sub Attach(grid As GridControl)
-            MyBase.Attach(grid)
-            AddHandler grid.Grid.CellMouseClick, AddressOf Grid_CellMouseClick
-        End Sub
-        Friend Overrides Sub Detach()
-            If GridControl IsNot Nothing Then RemoveHandler GridControl.Grid.CellMouseClick, AddressOf Grid_CellMouseClick
-            MyBase.Detach()
-        End Sub
-
-        Private Sub Grid_CellMouseClick(sender As Object, e As DataGridViewCellMouseEventArgs)
-            If e.RowIndex < 0 Then Exit Sub
-            Dim g = CType(sender, DataGridView)
-            Dim r = g.GetCellDisplayRectangle(e.ColumnIndex, e.RowIndex, False)
-            Dim me2 As New MouseEventArgs(e.Button, e.Clicks, r.X + e.X, r.Y + e.Y, e.Delta)
-            If e.ColumnIndex >= 0 Then RaiseEvent RowCellClick(Me, New RowCellClickEventArgs(me2, e.RowIndex, ColumnOfGridColumn(e.ColumnIndex)))
         End Sub
 
         Protected Overrides Sub OnRowCellStyle(iRow As Integer, col As GridColumn, oValue As Object, app As AppearanceObject)
@@ -1454,11 +1348,6 @@ Namespace DevExpress.XtraGrid.Views.Grid.ViewInfo
         Public ReadOnly Property InRowCell As Boolean
             Get
                 Return HitTest = GridHitTest.RowCell
-            End Get
-        End Property
-        Public ReadOnly Property InColumn As Boolean
-            Get
-                Return HitTest = GridHitTest.Column
             End Get
         End Property
     End Class

@@ -159,13 +159,11 @@ Namespace DevExpress.XtraReports.UI
 
     Public Class XRLabel
         Inherits XRControl
-        Public Property Angle As Single
         Public ReadOnly Property Summary As New XRSummary
     End Class
 
     Public Class XRSummary
         Public Property Running As Integer
-        Public Property Func As Integer
         Public Property FormatString As String = ""
     End Class
 
@@ -235,11 +233,6 @@ Namespace DevExpress.XtraReports.UI
                 Add(r)
             Next
         End Sub
-        Public ReadOnly Property LastRow As XRTableRow
-            Get
-                Return If(Count > 0, Me(Count - 1), Nothing)
-            End Get
-        End Property
         Protected Overrides Sub InsertItem(index As Integer, item As XRTableRow)
             item.Parent = _table
             MyBase.InsertItem(index, item)
@@ -347,7 +340,6 @@ Namespace DevExpress.XtraReports.UI
         End Property
         Public Property DataSource As Object
         Public Property DataMember As String = ""
-        Public Property DataAdapter As Object
         Public Property FilterString As String = ""
         Public Property Landscape As Boolean
         Public Property Margins As New Printing.Margins(100, 100, 100, 100)
@@ -358,7 +350,6 @@ Namespace DevExpress.XtraReports.UI
         Public Property ShowPrintStatusDialog As Boolean = True
         Public Property DisplayName As String = ""
         Public Property Version As String = ""
-        Public Property DrawWatermark As Boolean = True
 
         ''' <summary>Lays the report's texts onto a page (and a line per data row for each detail band).</summary>
         Public Sub CreateDocument()
@@ -495,7 +486,7 @@ Namespace DevExpress.XtraReports.UI
             ExportToText(sPath, New TextExportOptions)
         End Sub
 
-        ''' <summary>Printing needs a device: only StartPrint/EndPrint are raised.</summary>
+        ''' <summary>Printing needs a device: only StartPrint is raised.</summary>
         Public Sub Print()
             EnsureDocument() : _ps.RaisePrint()
         End Sub
@@ -562,10 +553,6 @@ Namespace DevExpress.XtraReports.UI
         Public Sub Print(ByVal sPrinterName As String)
             _report.Print(sPrinterName)
         End Sub
-        Public Function PrintDialog() As Boolean?
-            _report.Print()
-            Return True
-        End Function
         Friend Sub ShowPreview()
             _report.ShowPreview()
         End Sub

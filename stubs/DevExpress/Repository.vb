@@ -39,8 +39,6 @@ Namespace DevExpress.XtraEditors.Mask
             End Set
         End Property
         Public Property UseMaskAsDisplayFormat As Boolean
-        Public Property PlaceHolder As Char = "_"c
-        Public Property Culture As Globalization.CultureInfo
 
         ''' <summary>True when the typed character may stand in the text under this mask.</summary>
         Friend Function AllowsChar(ByVal c As Char) As Boolean
@@ -314,49 +312,6 @@ Namespace DevExpress.XtraEditors.Controls
         End Sub
     End Class
 
-    Friend Class ButtonPressedEventArgs
-        Inherits EventArgs
-        Public Sub New(ByVal btn As EditorButton)
-            Button = btn
-        End Sub
-        Public ReadOnly Property Button As EditorButton
-    End Class
-    Friend Delegate Sub ButtonPressedEventHandler(ByVal sender As Object, ByVal e As ButtonPressedEventArgs)
-
-    Friend Class ChangingEventArgs
-        Inherits CancelEventArgs
-        Public Sub New(ByVal oldVal As Object, ByVal newVal As Object)
-            OldValue = oldVal : NewValue = newVal
-        End Sub
-        Public ReadOnly Property OldValue As Object
-        Public Property NewValue As Object
-    End Class
-    Friend Delegate Sub ChangingEventHandler(ByVal sender As Object, ByVal e As ChangingEventArgs)
-
-    Friend Class CustomDisplayTextEventArgs
-        Inherits EventArgs
-        Public Sub New(ByVal val As Object, ByVal sText As String)
-            Value = val : DisplayText = sText
-        End Sub
-        Public ReadOnly Property Value As Object
-        Public Property DisplayText As String
-    End Class
-    Friend Delegate Sub CustomDisplayTextEventHandler(ByVal sender As Object, ByVal e As CustomDisplayTextEventArgs)
-
-    Public Class ClosedEventArgs
-        Inherits EventArgs
-        Friend Property CloseMode As PopupCloseMode
-    End Class
-    Public Delegate Sub ClosedEventHandler(ByVal sender As Object, ByVal e As ClosedEventArgs)
-
-    Friend Enum PopupCloseMode
-        Normal = 0
-        Cancel = 1
-        Immediate = 2
-        CloseUpKey = 3
-        ButtonClick = 4
-    End Enum
-
     ''' <summary>Items of a ComboBoxEdit (a CollectionBase, as callers cast it).</summary>
     Public Class ComboBoxItemCollection
         Inherits CollectionBase
@@ -586,26 +541,11 @@ Namespace DevExpress.XtraEditors.Repository
             End Set
         End Property
 
-        ''' <summary>Raised when a grid cell's editor of this item changes its value.</summary>
-        Friend Event EditValueChanged As EventHandler
-        Friend Event EditValueChanging As ChangingEventHandler
-        Public Event Validating As CancelEventHandler
         Public Event KeyDown As KeyEventHandler
-        Friend Event KeyPress As KeyPressEventHandler
         Public Event Click As EventHandler
-        Friend Event CustomDisplayText As CustomDisplayTextEventHandler
 
-        Friend Sub RaiseEditValueChanged(ByVal sender As Object)
-            RaiseEvent EditValueChanged(sender, EventArgs.Empty)
-        End Sub
-        Friend Sub RaiseKeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs)
-            RaiseEvent KeyPress(sender, e)
-        End Sub
         Friend Function GetDisplayText(ByVal val As Object) As String
-            Dim s As String = DisplayFormat.GetDisplayText(val)
-            Dim e As New CustomDisplayTextEventArgs(val, s)
-            RaiseEvent CustomDisplayText(Me, e)
-            Return e.DisplayText
+            Return DisplayFormat.GetDisplayText(val)
         End Function
 
         Public Sub BeginUpdate()
@@ -718,8 +658,6 @@ Namespace DevExpress.XtraEditors.Repository
         Inherits RepositoryItemTextEdit
         Private ReadOnly _buttons As New EditorButtonCollection
         Private _style As TextEditStyles = TextEditStyles.Standard
-        Friend Event ButtonClick As ButtonPressedEventHandler
-        Friend Event ButtonPressed As ButtonPressedEventHandler
 
         Public Sub New()
             _buttons.Add(New EditorButton(DefaultButtonKind))
@@ -744,10 +682,6 @@ Namespace DevExpress.XtraEditors.Repository
                 _style = value : OnChanged()
             End Set
         End Property
-        Friend Sub RaiseButtonClick(ByVal sender As Object, ByVal btn As EditorButton)
-            RaiseEvent ButtonPressed(sender, New ButtonPressedEventArgs(btn))
-            RaiseEvent ButtonClick(sender, New ButtonPressedEventArgs(btn))
-        End Sub
     End Class
 
     Public Class RepositoryItemPopupBase
@@ -763,7 +697,6 @@ Namespace DevExpress.XtraEditors.Repository
     Public Class RepositoryItemComboBox
         Inherits RepositoryItemPopupBase
         Private ReadOnly _items As New ComboBoxItemCollection
-        Friend Event SelectedIndexChanged As EventHandler
         Public Sub New()
             AddHandler _items.CollectionChanged, Sub() OnChanged()
         End Sub
@@ -774,9 +707,6 @@ Namespace DevExpress.XtraEditors.Repository
         End Property
         Public Property DropDownRows As Integer = 7
         Public Property Sorted As Boolean
-        Friend Sub RaiseSelectedIndexChanged(ByVal sender As Object)
-            RaiseEvent SelectedIndexChanged(sender, EventArgs.Empty)
-        End Sub
         Public Overrides Sub Assign(item As RepositoryItem)
             MyBase.Assign(item)
             If TypeOf item Is RepositoryItemComboBox Then

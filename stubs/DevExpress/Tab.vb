@@ -3,22 +3,10 @@ Imports DevExpress.Utils
 
 Namespace DevExpress.XtraTab
 
-    Friend Class TabPageChangedEventArgs
-        Inherits EventArgs
-        Public Sub New(ByVal prev As XtraTabPage, ByVal page As XtraTabPage)
-            PrevPage = prev : Me.Page = page
-        End Sub
-        Friend ReadOnly Property PrevPage As XtraTabPage
-        Public ReadOnly Property Page As XtraTabPage
-    End Class
-    Friend Delegate Sub TabPageChangedEventHandler(ByVal sender As Object, ByVal e As TabPageChangedEventArgs)
-
-    ''' <summary>Tab pages; SelectedTabPage and SelectedPageChanged as the callers use them.</summary>
+    ''' <summary>Tab pages; SelectedTabPage as the callers use it.</summary>
     Public Class XtraTabControl
         Inherits TabControl
         Implements ISupportInitialize
-        Private _prev As XtraTabPage
-        Friend Event SelectedPageChanged As TabPageChangedEventHandler
 
         Public Shadows ReadOnly Property Appearance As New AppearanceObject
         Public ReadOnly Property LookAndFeel As New DevExpress.LookAndFeel.UserLookAndFeel
@@ -34,24 +22,9 @@ Namespace DevExpress.XtraTab
             End Set
         End Property
 
-        Protected Overrides Sub OnSelectedIndexChanged(e As EventArgs)
-            MyBase.OnSelectedIndexChanged(e)
-            SyncSelection()
-        End Sub
-
-        ''' <summary>Raises SelectedPageChanged when the selected page is not the one last reported.</summary>
-        Friend Sub SyncSelection()
-            Dim cur = SelectedTabPage
-            If cur Is _prev Then Exit Sub
-            Dim prev = _prev
-            _prev = cur
-            RaiseEvent SelectedPageChanged(Me, New TabPageChangedEventArgs(prev, cur))
-        End Sub
-
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
         End Sub
         Public Sub EndInit() Implements ISupportInitialize.EndInit
-            _prev = SelectedTabPage
         End Sub
     End Class
 

@@ -86,15 +86,6 @@ Namespace DevExpress.XtraTreeList
     End Class
     Public Delegate Sub BeforeExpandEventHandler(ByVal sender As Object, ByVal e As BeforeExpandEventArgs)
 
-    Friend Class BeforeCollapseEventArgs
-        Inherits NodeEventArgs
-        Public Sub New(ByVal oNode As TreeListNode)
-            MyBase.New(oNode)
-        End Sub
-        Friend Property CanCollapse As Boolean = True
-    End Class
-    Friend Delegate Sub BeforeCollapseEventHandler(ByVal sender As Object, ByVal e As BeforeCollapseEventArgs)
-
     Public Class GetCustomNodeCellStyleEventArgs
         Inherits NodeEventArgs
         Public Sub New(ByVal oNode As TreeListNode, ByVal oColumn As TreeListColumn, ByVal oAppearance As AppearanceObject)
@@ -212,13 +203,9 @@ Namespace DevExpress.XtraTreeList
 
         Public Event FocusedNodeChanged As FocusedNodeChangedEventHandler
         Public Event AfterCheckNode As NodeEventHandler
-        Friend Event AfterExpand As NodeEventHandler
-        Friend Event AfterCollapse As NodeEventHandler
         Public Event BeforeExpand As BeforeExpandEventHandler
-        Friend Event BeforeCollapse As BeforeCollapseEventHandler
         Public Event NodeCellStyle As GetCustomNodeCellStyleEventHandler
         Public Event CellValueChanged As CellValueChangedEventHandler
-        Friend Event SelectionChanged As EventHandler
 
         Public Sub New()
             _columns = New TreeListColumnCollection(Me)
@@ -241,18 +228,6 @@ Namespace DevExpress.XtraTreeList
                                               RaiseEvent BeforeExpand(Me, be)
                                               e.Cancel = Not be.CanExpand
                                           End Sub
-            AddHandler Tree.BeforeCollapse, Sub(s, e)
-                                                If _syncing > 0 Then Exit Sub
-                                                Dim be As New BeforeCollapseEventArgs(NodeOf(e.Node))
-                                                RaiseEvent BeforeCollapse(Me, be)
-                                                e.Cancel = Not be.CanCollapse
-                                            End Sub
-            AddHandler Tree.AfterExpand, Sub(s, e)
-                                             If _syncing = 0 Then RaiseEvent AfterExpand(Me, New NodeEventArgs(NodeOf(e.Node)))
-                                         End Sub
-            AddHandler Tree.AfterCollapse, Sub(s, e)
-                                               If _syncing = 0 Then RaiseEvent AfterCollapse(Me, New NodeEventArgs(NodeOf(e.Node)))
-                                           End Sub
             AddHandler Tree.NodeMouseClick, Sub(s, e)
                                                 If e.Button = MouseButtons.Right Then Tree.SelectedNode = e.Node
                                             End Sub
@@ -536,9 +511,6 @@ Namespace DevExpress.XtraTreeList
         Public Sub BestFitColumns()
         End Sub
         Friend Sub PopulateColumns()
-        End Sub
-        Public Sub MoveFirst()
-            If _nodes.Count > 0 Then FocusedNode = _nodes(0)
         End Sub
 
         Friend Sub RefreshAll()
