@@ -27,23 +27,14 @@ Namespace DevExpress.XtraReports.UI
         Public Property Expression As String = ""
     End Class
 
-    Public Class XRControlCollection
-        Inherits ObjectModel.Collection(Of XRControl)
+    ''' <summary>The controls or bands of a report control: each one added takes the owner as its parent.</summary>
+    Public Class XRControlCollection(Of T As XRControl)
+        Inherits ObjectModel.Collection(Of T)
         Private ReadOnly _owner As XRControl
         Public Sub New(ByVal owner As XRControl)
             _owner = owner
         End Sub
-        Public Sub AddRange(ByVal items As XRControl())
-            For Each c In items
-                Add(c)
-            Next
-        End Sub
-        Default Public Overloads ReadOnly Property Item(ByVal sName As String) As XRControl
-            Get
-                Return Me.FirstOrDefault(Function(c) String.Equals(c.Name, sName, StringComparison.OrdinalIgnoreCase))
-            End Get
-        End Property
-        Protected Overrides Sub InsertItem(index As Integer, item As XRControl)
+        Protected Overrides Sub InsertItem(index As Integer, item As T)
             item.Parent = _owner
             MyBase.InsertItem(index, item)
         End Sub
@@ -52,13 +43,13 @@ Namespace DevExpress.XtraReports.UI
     ''' <summary>A control of a report: its text, font, bounds and child controls.</summary>
     Public Class XRControl
         Inherits Component
-        Private ReadOnly _controls As XRControlCollection
+        Private ReadOnly _controls As XRControlCollection(Of XRControl)
         Public Event BeforePrint As EventHandler
 
         Public Sub New()
-            _controls = New XRControlCollection(Me)
+            _controls = New XRControlCollection(Of XRControl)(Me)
         End Sub
-        Public ReadOnly Property Controls As XRControlCollection
+        Public ReadOnly Property Controls As XRControlCollection(Of XRControl)
             Get
                 Return _controls
             End Get
@@ -123,14 +114,6 @@ Namespace DevExpress.XtraReports.UI
                 Return TryCast(p, XtraReport)
             End Get
         End Property
-        Public Function FindControl(ByVal sName As String, ByVal bIgnoreCase As Boolean) As XRControl
-            For Each c In _controls
-                If String.Equals(c.Name, sName, If(bIgnoreCase, StringComparison.OrdinalIgnoreCase, StringComparison.Ordinal)) Then Return c
-                Dim f = c.FindControl(sName, bIgnoreCase)
-                If f IsNot Nothing Then Return f
-            Next
-            Return Nothing
-        End Function
         Friend Sub RaiseBeforePrint()
             RaiseEvent BeforePrint(Me, EventArgs.Empty)
             For Each c In _controls.ToList()
@@ -181,85 +164,12 @@ Namespace DevExpress.XtraReports.UI
         End Sub
     End Class
 
-    Public Class XRTableCell
-        Inherits XRLabel
-        Public Property Weight As Double = 1
-    End Class
-
-    Public Class XRTableCellCollection
-        Inherits ObjectModel.Collection(Of XRTableCell)
-        Private ReadOnly _row As XRTableRow
-        Public Sub New(ByVal row As XRTableRow)
-            _row = row
-        End Sub
-        Public Sub AddRange(ByVal items As XRTableCell())
-            For Each c In items
-                Add(c)
-            Next
-        End Sub
-        Protected Overrides Sub InsertItem(index As Integer, item As XRTableCell)
-            item.Parent = _row
-            MyBase.InsertItem(index, item)
-        End Sub
-    End Class
-
     Public Class XRTableRow
         Inherits XRControl
-        Private ReadOnly _cells As XRTableCellCollection
-        Public Sub New()
-            _cells = New XRTableCellCollection(Me)
-        End Sub
-        Public ReadOnly Property Cells As XRTableCellCollection
-            Get
-                Return _cells
-            End Get
-        End Property
-        Public Property Weight As Double = 1
-        Friend Overrides Sub CollectText(lines As List(Of String))
-            If Not Visible Then Exit Sub
-            Dim s = String.Join(vbTab, _cells.Where(Function(c) c.Visible).Select(Function(c) c.Text))
-            If s.Trim() <> "" Then lines.Add(s)
-        End Sub
-    End Class
-
-    Public Class XRTableRowCollection
-        Inherits ObjectModel.Collection(Of XRTableRow)
-        Private ReadOnly _table As XRTable
-        Public Sub New(ByVal table As XRTable)
-            _table = table
-        End Sub
-        Public Sub AddRange(ByVal items As XRTableRow())
-            For Each r In items
-                Add(r)
-            Next
-        End Sub
-        Protected Overrides Sub InsertItem(index As Integer, item As XRTableRow)
-            item.Parent = _table
-            MyBase.InsertItem(index, item)
-        End Sub
     End Class
 
     Public Class XRTable
         Inherits XRControl
-        Private ReadOnly _rows As XRTableRowCollection
-        Public Sub New()
-            _rows = New XRTableRowCollection(Me)
-        End Sub
-        Public ReadOnly Property Rows As XRTableRowCollection
-            Get
-                Return _rows
-            End Get
-        End Property
-        Public Shadows Sub BeginInit()
-        End Sub
-        Public Shadows Sub EndInit()
-        End Sub
-        Friend Overrides Sub CollectText(lines As List(Of String))
-            If Not Visible Then Exit Sub
-            For Each r In _rows
-                r.CollectText(lines)
-            Next
-        End Sub
     End Class
 
     ''' <summary>A band of a report (header, detail, footer ...).</summary>
@@ -275,40 +185,18 @@ Namespace DevExpress.XtraReports.UI
         Inherits Band
     End Class
 
-    Public Class BandCollection
-        Inherits ObjectModel.Collection(Of Band)
-        Private ReadOnly _owner As XRControl
-        Public Sub New(ByVal owner As XRControl)
-            _owner = owner
-        End Sub
-        Public Sub AddRange(ByVal items As Band())
-            For Each b In items
-                Add(b)
-            Next
-        End Sub
-        Default Public Overloads ReadOnly Property Item(ByVal sName As String) As Band
-            Get
-                Return Me.FirstOrDefault(Function(b) String.Equals(b.Name, sName, StringComparison.OrdinalIgnoreCase))
-            End Get
-        End Property
-        Protected Overrides Sub InsertItem(index As Integer, item As Band)
-            item.Parent = _owner
-            MyBase.InsertItem(index, item)
-        End Sub
-    End Class
-
     ''' <summary>A report: bands, data source, parameters, page settings and exports (texts only; see the file's top).</summary>
     Public Class XtraReport
         Inherits XRControl
-        Private ReadOnly _bands As BandCollection
+        Private ReadOnly _bands As XRControlCollection(Of Band)
         Private ReadOnly _ps As New PrintingSystem
         Private ReadOnly _parameters As New ParameterCollection
 
         Public Sub New()
-            _bands = New BandCollection(Me)
+            _bands = New XRControlCollection(Of Band)(Me)
         End Sub
 
-        Public ReadOnly Property Bands As BandCollection
+        Public ReadOnly Property Bands As XRControlCollection(Of Band)
             Get
                 Return _bands
             End Get
