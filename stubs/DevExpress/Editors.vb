@@ -58,7 +58,7 @@ Namespace DevExpress.XtraEditors
     Friend Module EditHelper
         Friend Function ToFormsBorder(ByVal e As BorderStyles) As BorderStyle
             Select Case e
-                Case BorderStyles.NoBorder : Return BorderStyle.None
+                Case BorderStyles.NoBorder, BorderStyles.Default : Return BorderStyle.None
                 Case BorderStyles.Style3D : Return BorderStyle.Fixed3D
                 Case Else : Return BorderStyle.FixedSingle
             End Select
@@ -461,7 +461,7 @@ Namespace DevExpress.XtraEditors
             End Get
         End Property
 
-        ''' <summary>The control shown in the drop-down (filled by each editor).</summary>
+        ''' <summary>The control shown in the drop-down (filled by each editor); Enter in it takes the choice, Escape drops it.</summary>
         Protected Overridable Function CreatePopupControl() As Control
             Return Nothing
         End Function
@@ -474,6 +474,10 @@ Namespace DevExpress.XtraEditors
             If Properties.ReadOnly OrElse Not Enabled OrElse IsPopupOpen Then Exit Sub
             _popupControl = CreatePopupControl()
             If _popupControl Is Nothing Then Exit Sub
+            AddHandler _popupControl.KeyDown, Sub(s, e)
+                                                  If e.KeyCode = Keys.Enter Then ClosePopup()
+                                                  If e.KeyCode = Keys.Escape Then CancelPopup()
+                                              End Sub
             _dropDown = New ToolStripDropDown With {.Padding = New Padding(0), .AutoClose = True}
             Dim host As New ToolStripControlHost(_popupControl) With {.Margin = New Padding(0), .Padding = New Padding(0), .AutoSize = False, .Size = _popupControl.Size}
             _dropDown.Items.Add(host)
@@ -584,10 +588,6 @@ Namespace DevExpress.XtraEditors
             lst.Height = Math.Max(1, Math.Min(Properties.DropDownRows, Math.Max(1, lst.Items.Count))) * lst.ItemHeight + 4
             lst.SelectedIndex = _selectedIndex
             AddHandler lst.Click, Sub() ClosePopup()
-            AddHandler lst.KeyDown, Sub(s, e)
-                                        If e.KeyCode = Keys.Enter Then ClosePopup()
-                                        If e.KeyCode = Keys.Escape Then CancelPopup()
-                                    End Sub
             Return lst
         End Function
 
@@ -681,10 +681,6 @@ Namespace DevExpress.XtraEditors
             Dim cal As New MonthCalendar With {.MaxSelectionCount = 1}
             If TypeOf EditValue Is DateTime Then cal.SetDate(CType(EditValue, DateTime))
             AddHandler cal.DateSelected, Sub() ClosePopup()
-            AddHandler cal.KeyDown, Sub(s, e)
-                                        If e.KeyCode = Keys.Enter Then ClosePopup()
-                                        If e.KeyCode = Keys.Escape Then CancelPopup()
-                                    End Sub
             Return cal
         End Function
 
@@ -835,10 +831,6 @@ Namespace DevExpress.XtraEditors
             lst.Height = Math.Max(1, Math.Min(LookUpProperties.DropDownRows, Math.Max(1, lst.Items.Count))) * lst.ItemHeight + 4
             lst.SelectedIndex = Math.Min(ItemIndex, lst.Items.Count - 1)
             AddHandler lst.Click, Sub() ClosePopup()
-            AddHandler lst.KeyDown, Sub(s, e)
-                                        If e.KeyCode = Keys.Enter Then ClosePopup()
-                                        If e.KeyCode = Keys.Escape Then CancelPopup()
-                                    End Sub
             Return lst
         End Function
 
@@ -920,10 +912,6 @@ Namespace DevExpress.XtraEditors
             Next
             lst.Width = Math.Max(Width, 80)
             lst.Height = Math.Max(1, Math.Min(Properties.DropDownRows, Math.Max(1, lst.Items.Count))) * lst.ItemHeight + 6
-            AddHandler lst.KeyDown, Sub(s, e)
-                                        If e.KeyCode = Keys.Enter Then ClosePopup()
-                                        If e.KeyCode = Keys.Escape Then CancelPopup()
-                                    End Sub
             AddHandler lst.Leave, Sub() ClosePopup()
             Return lst
         End Function
@@ -1237,7 +1225,7 @@ Namespace DevExpress.XtraEditors
             End Get
             Set(value As BorderStyles)
                 _border = value
-                MyBase.BorderStyle = If(value = BorderStyles.Default OrElse value = BorderStyles.NoBorder, System.Windows.Forms.BorderStyle.None, ToFormsBorder(value))
+                MyBase.BorderStyle = ToFormsBorder(value)
             End Set
         End Property
 
@@ -1563,7 +1551,7 @@ Namespace DevExpress.XtraEditors
             End Get
             Set(value As BorderStyles)
                 _border = value
-                MyBase.BorderStyle = If(value = BorderStyles.NoBorder OrElse value = BorderStyles.Default, System.Windows.Forms.BorderStyle.None, ToFormsBorder(value))
+                MyBase.BorderStyle = ToFormsBorder(value)
             End Set
         End Property
 
@@ -1615,7 +1603,7 @@ Namespace DevExpress.XtraEditors
             End Get
             Set(value As BorderStyles)
                 _border = value
-                MyBase.BorderStyle = If(value = BorderStyles.NoBorder OrElse value = BorderStyles.Default, System.Windows.Forms.BorderStyle.None, ToFormsBorder(value))
+                MyBase.BorderStyle = ToFormsBorder(value)
             End Set
         End Property
     End Class
