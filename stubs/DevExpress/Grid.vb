@@ -235,20 +235,6 @@ Namespace DevExpress.XtraGrid
         Public Sub Print()
         End Sub
 
-        ''' <summary>Writes the rows shown as comma-separated text.</summary>
-        Public Sub ExportToCsv(ByVal sFilePath As String)
-            If TypeOf _mainView Is ColumnView Then CType(_mainView, ColumnView).ExportToCsv(sFilePath)
-        End Sub
-        Public Sub ExportToText(ByVal sFilePath As String)
-            ExportToCsv(sFilePath)
-        End Sub
-        Public Sub ExportToXls(ByVal sFilePath As String)
-            ExportToCsv(sFilePath)
-        End Sub
-        Public Sub ExportToXlsx(ByVal sFilePath As String)
-            ExportToCsv(sFilePath)
-        End Sub
-
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
             _init += 1
         End Sub

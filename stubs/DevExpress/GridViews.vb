@@ -864,11 +864,6 @@ Namespace DevExpress.XtraGrid.Views.Base
             sw.WriteLine("</table></body></html>")
             sw.Flush()
         End Sub
-        Public Sub ExportToHtml(ByVal sFilePath As String)
-            Using fs As New IO.FileStream(sFilePath, IO.FileMode.Create)
-                ExportToHtml(fs)
-            End Using
-        End Sub
 
         ''' <summary>Writes the rows shown as an RTF table.</summary>
         Public Sub ExportToRtf(ByVal stream As IO.Stream)
@@ -912,15 +907,6 @@ Namespace DevExpress.XtraGrid.Views.Base
             ExportToRtf(stream)
         End Sub
 
-        Public Sub ExportToXlsx(ByVal sFilePath As String)
-            ExportToCsv(sFilePath)
-        End Sub
-        Public Sub ExportToXls(ByVal sFilePath As String)
-            ExportToCsv(sFilePath)
-        End Sub
-        Public Sub ExportToText(ByVal sFilePath As String)
-            ExportToCsv(sFilePath)
-        End Sub
         ''' <summary>Writes the rows shown with the options' separator, as text, to a stream.</summary>
         Public Sub ExportToCsv(ByVal stream As IO.Stream, ByVal options As DevExpress.XtraPrinting.TextExportOptions)
             Dim opt = If(options, New DevExpress.XtraPrinting.CsvExportOptions)
@@ -938,24 +924,7 @@ Namespace DevExpress.XtraGrid.Views.Base
             Next
             sw.Flush()
         End Sub
-        Public Sub ExportToCsv(ByVal sFilePath As String, ByVal options As DevExpress.XtraPrinting.TextExportOptions)
-            Using fs As New IO.FileStream(sFilePath, IO.FileMode.Create)
-                ExportToCsv(fs, options)
-            End Using
-        End Sub
-        Public Sub ExportToText(ByVal stream As IO.Stream, ByVal options As DevExpress.XtraPrinting.TextExportOptions)
-            ExportToCsv(stream, If(options, New DevExpress.XtraPrinting.TextExportOptions))
-        End Sub
-        Public Sub ExportToText(ByVal sFilePath As String, ByVal options As DevExpress.XtraPrinting.TextExportOptions)
-            ExportToCsv(sFilePath, If(options, New DevExpress.XtraPrinting.TextExportOptions))
-        End Sub
         ''' <summary>The spreadsheet formats are not written by this stand-in: the rows go out as comma-separated text.</summary>
-        Public Sub ExportToXls(ByVal stream As IO.Stream, ByVal options As DevExpress.XtraPrinting.XlsExportOptions)
-            ExportToCsv(stream, New DevExpress.XtraPrinting.CsvExportOptions)
-        End Sub
-        Public Sub ExportToXlsx(ByVal stream As IO.Stream, ByVal options As DevExpress.XtraPrinting.XlsxExportOptions)
-            ExportToCsv(stream, New DevExpress.XtraPrinting.CsvExportOptions)
-        End Sub
         Public Sub ExportToXls(ByVal stream As IO.Stream)
             ExportToCsv(stream, New DevExpress.XtraPrinting.CsvExportOptions)
         End Sub

@@ -284,12 +284,6 @@ Namespace DevExpress.XtraReports.UI
         Public Sub ExportToPdf(ByVal stream As IO.Stream)
             EnsureDocument() : PlainExport.WritePdf(stream, _ps.Pages)
         End Sub
-        Public Sub ExportToPdf(ByVal sPath As String, ByVal options As PdfExportOptions)
-            ExportToPdf(sPath)
-        End Sub
-        Public Sub ExportToPdf(ByVal stream As IO.Stream, ByVal options As PdfExportOptions)
-            ExportToPdf(stream)
-        End Sub
         Public Sub ExportToHtml(ByVal sPath As String)
             Using fs As New IO.FileStream(sPath, IO.FileMode.Create)
                 ExportToHtml(fs)
@@ -298,16 +292,8 @@ Namespace DevExpress.XtraReports.UI
         Public Sub ExportToHtml(ByVal stream As IO.Stream)
             EnsureDocument() : PlainExport.WriteHtml(stream, _ps.Pages)
         End Sub
-        Public Sub ExportToHtml(ByVal sPath As String, ByVal options As HtmlExportOptions)
-            ExportToHtml(sPath)
-        End Sub
         Public Sub ExportToHtml(ByVal stream As IO.Stream, ByVal options As HtmlExportOptions)
             ExportToHtml(stream)
-        End Sub
-        Public Sub ExportToImage(ByVal sPath As String)
-            Using fs As New IO.FileStream(sPath, IO.FileMode.Create)
-                ExportToImage(fs, New ImageExportOptions)
-            End Using
         End Sub
         Public Sub ExportToImage(ByVal sPath As String, ByVal options As ImageExportOptions)
             Using fs As New IO.FileStream(sPath, IO.FileMode.Create)
@@ -317,61 +303,20 @@ Namespace DevExpress.XtraReports.UI
         Public Sub ExportToImage(ByVal stream As IO.Stream, ByVal options As ImageExportOptions)
             EnsureDocument() : PlainExport.WriteImage(stream, If(options, New ImageExportOptions).Format)
         End Sub
-        Public Sub ExportToText(ByVal sPath As String)
-            ExportToText(sPath, New TextExportOptions)
-        End Sub
-        Public Sub ExportToText(ByVal sPath As String, ByVal options As TextExportOptions)
-            Using fs As New IO.FileStream(sPath, IO.FileMode.Create)
-                ExportToText(fs, options)
-            End Using
-        End Sub
         Public Sub ExportToText(ByVal stream As IO.Stream, ByVal options As TextExportOptions)
             EnsureDocument()
             Dim opt = If(options, New TextExportOptions)
             Dim pages = _ps.Pages.Select(Function(p) New Page(p.Lines.Select(Function(s) s.Replace(vbTab, opt.Separator)))).ToList()
             PlainExport.WriteText(stream, pages, opt.Encoding)
         End Sub
-        Public Sub ExportToCsv(ByVal sPath As String)
-            ExportToText(sPath, New CsvExportOptions)
-        End Sub
-        Public Sub ExportToCsv(ByVal sPath As String, ByVal options As CsvExportOptions)
-            ExportToText(sPath, options)
-        End Sub
-        Public Sub ExportToCsv(ByVal stream As IO.Stream, ByVal options As CsvExportOptions)
-            ExportToText(stream, options)
-        End Sub
-        Public Sub ExportToXls(ByVal sPath As String)
-            ExportToText(sPath, New TextExportOptions)
-        End Sub
         Public Sub ExportToXls(ByVal stream As IO.Stream, ByVal options As XlsExportOptions)
-            ExportToText(stream, New TextExportOptions)
-        End Sub
-        Public Sub ExportToXlsx(ByVal stream As IO.Stream, ByVal options As XlsxExportOptions)
             ExportToText(stream, New TextExportOptions)
         End Sub
         Public Sub ExportToXlsx(ByVal stream As IO.Stream)
             ExportToText(stream, New TextExportOptions)
         End Sub
-        Public Sub ExportToXls(ByVal stream As IO.Stream)
-            ExportToText(stream, New TextExportOptions)
-        End Sub
         Public Sub ExportToRtf(ByVal stream As IO.Stream)
             ExportToText(stream, New TextExportOptions)
-        End Sub
-        Public Sub ExportToText(ByVal stream As IO.Stream)
-            ExportToText(stream, New TextExportOptions)
-        End Sub
-        Public Sub ExportToXls(ByVal sPath As String, ByVal options As XlsExportOptions)
-            ExportToText(sPath, New TextExportOptions)
-        End Sub
-        Public Sub ExportToXlsx(ByVal sPath As String)
-            ExportToText(sPath, New TextExportOptions)
-        End Sub
-        Public Sub ExportToXlsx(ByVal sPath As String, ByVal options As XlsxExportOptions)
-            ExportToText(sPath, New TextExportOptions)
-        End Sub
-        Public Sub ExportToRtf(ByVal sPath As String)
-            ExportToText(sPath, New TextExportOptions)
         End Sub
 
         ''' <summary>Printing needs a device: only StartPrint is raised.</summary>
