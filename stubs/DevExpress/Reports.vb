@@ -323,9 +323,6 @@ Namespace DevExpress.XtraReports.UI
         Public Sub Print()
             EnsureDocument() : _ps.RaisePrint()
         End Sub
-        Public Sub Print(ByVal sPrinterName As String)
-            PrinterName = sPrinterName : Print()
-        End Sub
         Friend Sub ShowPreview()
             EnsureDocument()
         End Sub
@@ -334,8 +331,6 @@ Namespace DevExpress.XtraReports.UI
             Return DialogResult.OK
         End Function
 
-        Public Sub LoadLayout(ByVal sPath As String)
-        End Sub
         Public Sub LoadLayout(ByVal stream As IO.Stream)
         End Sub
         Public Shared Function FromStream(ByVal stream As IO.Stream, ByVal bLoadState As Boolean) As XtraReport
@@ -382,9 +377,6 @@ Namespace DevExpress.XtraReports.UI
 
         Public Sub Print()
             _report.Print()
-        End Sub
-        Public Sub Print(ByVal sPrinterName As String)
-            _report.Print(sPrinterName)
         End Sub
         Friend Sub ShowPreview()
             _report.ShowPreview()

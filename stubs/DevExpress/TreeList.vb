@@ -384,19 +384,6 @@ Namespace DevExpress.XtraTreeList
         Public Function AppendNode(ByVal nodeData As Object, ByVal parentNodeId As Integer) As TreeListNode
             Return AppendNode(nodeData, If(parentNodeId < 0, Nothing, FindNodeByID(parentNodeId)))
         End Function
-        Public Function AppendNode(ByVal nodeData As Object, ByVal parentNodeId As Integer, ByVal tag As Object) As TreeListNode
-            Return AppendNode(nodeData, If(parentNodeId < 0, Nothing, FindNodeByID(parentNodeId)), tag)
-        End Function
-        Public Function AppendNode(ByVal nodeData As Object, ByVal parentNodeId As Integer, ByVal imageIndex As Integer, ByVal selectImageIndex As Integer, ByVal stateImageIndex As Integer) As TreeListNode
-            Dim n = AppendNode(nodeData, parentNodeId)
-            n.ImageIndex = imageIndex : n.SelectImageIndex = selectImageIndex : n.StateImageIndex = stateImageIndex
-            Return n
-        End Function
-        Public Function AppendNode(ByVal nodeData As Object, ByVal parentNode As TreeListNode, ByVal imageIndex As Integer, ByVal selectImageIndex As Integer, ByVal stateImageIndex As Integer) As TreeListNode
-            Dim n = AppendNode(nodeData, parentNode)
-            n.ImageIndex = imageIndex : n.SelectImageIndex = selectImageIndex : n.StateImageIndex = stateImageIndex
-            Return n
-        End Function
 
         Public Function GetNodeIndex(ByVal node As TreeListNode) As Integer
             If node Is Nothing OrElse node.Owner Is Nothing Then Return -1
@@ -409,9 +396,6 @@ Namespace DevExpress.XtraTreeList
         End Sub
         ''' <summary>Moves the node under another parent (Nothing = root).</summary>
         Public Function MoveNode(ByVal sourceNode As TreeListNode, ByVal destinationNode As TreeListNode) As Boolean
-            Return MoveNode(sourceNode, destinationNode, False)
-        End Function
-        Public Function MoveNode(ByVal sourceNode As TreeListNode, ByVal destinationNode As TreeListNode, ByVal bModifySource As Boolean) As Boolean
             If sourceNode Is Nothing Then Return False
             Dim p = destinationNode
             While p IsNot Nothing
@@ -787,7 +771,7 @@ Namespace DevExpress.XtraTreeList.Nodes
         Private _owner As TreeListNodes
         Private _checkState As CheckState
         Private _expanded As Boolean
-        Private _imageIndex As Integer = -1, _selectImageIndex As Integer = -1, _stateImageIndex As Integer = -1
+        Private _imageIndex As Integer = -1, _stateImageIndex As Integer = -1
         Private _visible As Boolean = True
         Private _tag As Object
         Friend ReadOnly TreeNode As New TreeNode
@@ -938,14 +922,6 @@ Namespace DevExpress.XtraTreeList.Nodes
                 _imageIndex = value : UpdateTreeNode()
             End Set
         End Property
-        Friend Property SelectImageIndex As Integer
-            Get
-                Return _selectImageIndex
-            End Get
-            Set(value As Integer)
-                _selectImageIndex = value : UpdateTreeNode()
-            End Set
-        End Property
         Public Property StateImageIndex As Integer
             Get
                 Return _stateImageIndex
@@ -1031,9 +1007,8 @@ Namespace DevExpress.XtraTreeList.Nodes
             If TreeNode.Text <> sText Then TreeNode.Text = sText
             If tl IsNot Nothing Then
                 Dim iImg = If(tl.UsesStateImages, _stateImageIndex, _imageIndex)
-                Dim iSel = If(tl.UsesStateImages, _stateImageIndex, If(_selectImageIndex >= 0, _selectImageIndex, _imageIndex))
                 If TreeNode.ImageIndex <> iImg Then TreeNode.ImageIndex = iImg
-                If TreeNode.SelectedImageIndex <> iSel Then TreeNode.SelectedImageIndex = iSel
+                If TreeNode.SelectedImageIndex <> iImg Then TreeNode.SelectedImageIndex = iImg
                 Dim app = tl.GetNodeStyle(Me)
                 TreeNode.ForeColor = If(app.Options.UseForeColor, app.ForeColor, If(_checkState = CheckState.Indeterminate, SystemColors.GrayText, Color.Empty))
                 TreeNode.BackColor = If(app.Options.UseBackColor, app.BackColor, Color.Empty)
