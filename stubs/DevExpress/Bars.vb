@@ -21,11 +21,6 @@ Namespace DevExpress.XtraBars.Navigation
     Public Class AccordionControlElement
         Inherits Component
         Private ReadOnly _elements As New AccordionControlElementCollection(Me)
-        Public Sub New()
-        End Sub
-        Public Sub New(ByVal eStyle As ElementStyle)
-            Style = eStyle
-        End Sub
         Public Property Text As String = ""
         Public Property Name As String = ""
         Public Property Tag As Object

@@ -1621,11 +1621,6 @@ Namespace DevExpress.XtraEditors.DXErrorProvider
 
     Public Class DXErrorProvider
         Inherits ErrorProvider
-        Public Sub New()
-        End Sub
-        Public Sub New(ByVal container As ContainerControl)
-            MyBase.New(container)
-        End Sub
         Friend Overloads Sub SetError(ByVal ctl As Control, ByVal sText As String, ByVal eType As ErrorType)
             MyBase.SetError(ctl, sText)
         End Sub

@@ -8,11 +8,6 @@ Imports System.ComponentModel.Design
 Namespace DevExpress.Pdf
 
     Public Class PdfPrinterSettings
-        Public Sub New()
-        End Sub
-        Public Sub New(ByVal settings As Printing.PrinterSettings)
-            Me.Settings = settings
-        End Sub
         Public Property Settings As New Printing.PrinterSettings
     End Class
 
@@ -385,11 +380,6 @@ Namespace DevExpress.XtraScheduler
     Public Class SchedulerStorage
         Inherits Component
         Implements ISupportInitialize
-        Public Sub New()
-        End Sub
-        Public Sub New(ByVal container As IContainer)
-            If container IsNot Nothing Then container.Add(Me)
-        End Sub
         Public ReadOnly Property Appointments As New AppointmentStorage
         Public ReadOnly Property Resources As New ResourceStorage
         Public ReadOnly Property AppointmentDependencies As New AppointmentDependencyStorage
@@ -558,11 +548,6 @@ Namespace DevExpress.DataAccess.ConnectionParameters
 
     Public Class MsSqlConnectionParameters
         Inherits DataConnectionParametersBase
-        Public Sub New()
-        End Sub
-        Public Sub New(ByVal sServerName As String, ByVal sDatabaseName As String, ByVal sUserName As String, ByVal sPassword As String, ByVal eAuthorization As MsSqlAuthorizationType)
-            ServerName = sServerName : DatabaseName = sDatabaseName : UserName = sUserName : Password = sPassword : AuthorizationType = eAuthorization
-        End Sub
         Public Property ServerName As String = ""
         Public Property DatabaseName As String = ""
         Public Property UserName As String = ""
@@ -582,26 +567,11 @@ Namespace DevExpress.DataAccess.ConnectionParameters
         End Function
     End Class
 
-    Friend Class CustomStringConnectionParameters
-        Inherits DataConnectionParametersBase
-        Public Sub New()
-        End Sub
-        Public Sub New(ByVal sConnectionString As String)
-            ConnectionString = sConnectionString
-        End Sub
-        Public Property ConnectionString As String = ""
-    End Class
-
 End Namespace
 
 Namespace DevExpress.DataAccess.Sql
 
     Public Class QueryParameter
-        Public Sub New()
-        End Sub
-        Public Sub New(ByVal sName As String, ByVal t As Type, ByVal oValue As Object)
-            Name = sName : Type = t : Value = oValue
-        End Sub
         Public Property Name As String = ""
         Public Property Type As Type = GetType(String)
         Public Property Value As Object
@@ -614,11 +584,6 @@ Namespace DevExpress.DataAccess.Sql
 
     Public Class CustomSqlQuery
         Inherits SqlQuery
-        Public Sub New()
-        End Sub
-        Public Sub New(ByVal sName As String, ByVal sSql As String)
-            Name = sName : Sql = sSql
-        End Sub
         Public Property Sql As String = ""
     End Class
 
@@ -660,7 +625,6 @@ Namespace DevExpress.DataAccess.Sql
         Friend Function GetConnectionString() As String
             If ConnectionString <> "" Then Return ConnectionString
             If TypeOf ConnectionParameters Is DevExpress.DataAccess.ConnectionParameters.MsSqlConnectionParameters Then Return CType(ConnectionParameters, DevExpress.DataAccess.ConnectionParameters.MsSqlConnectionParameters).GetConnectionString()
-            If TypeOf ConnectionParameters Is DevExpress.DataAccess.ConnectionParameters.CustomStringConnectionParameters Then Return CType(ConnectionParameters, DevExpress.DataAccess.ConnectionParameters.CustomStringConnectionParameters).ConnectionString
             Return ""
         End Function
         Public Function Open() As Common.DbConnection
@@ -694,14 +658,6 @@ Namespace DevExpress.DataAccess.Sql
         Public Shared Property DisableCustomQueryValidation As Boolean
         Public Event ConfigureDataConnection As ConfigureDataConnectionEventHandler
 
-        Public Sub New()
-        End Sub
-        Public Sub New(ByVal sConnectionName As String)
-            Connection.Name = sConnectionName
-        End Sub
-        Public Sub New(ByVal oParameters As DevExpress.DataAccess.ConnectionParameters.DataConnectionParametersBase)
-            Connection.ConnectionParameters = oParameters
-        End Sub
         Public Property Name As String = ""
         Friend Property ConnectionName As String
             Get

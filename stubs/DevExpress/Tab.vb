@@ -36,12 +36,6 @@ Namespace DevExpress.XtraTab
     Public Class XtraTabPage
         Inherits TabPage
 
-        Public Sub New()
-        End Sub
-        Public Sub New(ByVal sText As String)
-            MyBase.New(sText)
-        End Sub
-
         Public ReadOnly Property Appearance As New TabPageAppearance
         Public ReadOnly Property ImageOptions As New ImageOptions
         Public Property Tooltip As String

@@ -307,12 +307,6 @@ Namespace DevExpress.Utils
         Inherits Component
         Private ReadOnly _list As New ImageList With {.ColorDepth = ColorDepth.Depth32Bit}
 
-        Public Sub New()
-        End Sub
-        Public Sub New(ByVal container As IContainer)
-            If container IsNot Nothing Then container.Add(Me)
-        End Sub
-
         Public Property ImageSize As Size
             Get
                 Return _list.ImageSize
