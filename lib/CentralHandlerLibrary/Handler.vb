@@ -201,7 +201,7 @@ Public Class Handler
                 sSQL = sSQL.Substring(0, sSQL.Length - 4) & " FROM [SysMessage] " &
                        " LEFT JOIN [SysMessage_ML] ON [SysMessage_ML].[SysMessageID] = [SysMessage].[ID] AND [SysMessage_ML].[LanguageID] = @LanguageID " &
                        " WHERE [SysMessage].[Name] = @Name"
-                Dim dtbMessage As DataTable = GetDataTable(sSQL, "@LanguageID", lLanguageID, "@Name", sMessageID)
+                Dim dtbMessage As DataTable = GetDataTable(DatabaseObject, sSQL, "@LanguageID", lLanguageID, "@Name", sMessageID)
                 If dtbMessage.Rows.Count > 0 AndAlso Not IsDBNull(dtbMessage.Rows(0)(0)) Then sText = dtbMessage.Rows(0)(0).ToString
             End If
         Catch ex As Exception
@@ -216,10 +216,11 @@ Public Class Handler
     End Function
 
     ''' <summary>
-    ''' Runs a query with its values as parameters on a new connection of DatabaseObject.
+    ''' Runs a query with its values as parameters, given as name/value pairs, on a new connection of
+    ''' oConnector (a handler's DatabaseObject, late-bound).
     ''' </summary>
-    Private Function GetDataTable(ByVal sSQL As String, ByVal ParamArray oNamesAndValues() As Object) As DataTable
-        Dim conDB As DbConnection = CType(DatabaseObject.GetNewConnection(), DbConnection)
+    Public Shared Function GetDataTable(ByVal oConnector As Object, ByVal sSQL As String, ByVal ParamArray oNamesAndValues() As Object) As DataTable
+        Dim conDB As DbConnection = CType(oConnector.GetNewConnection(), DbConnection)
         Try
             If conDB.State <> ConnectionState.Open Then conDB.Open()
             Using cmdQuery As DbCommand = conDB.CreateCommand()

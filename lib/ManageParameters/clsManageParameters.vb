@@ -1,4 +1,3 @@
-Imports System.Data.Common
 Imports System.Reflection
 Imports LANTAVIA.Entities
 Imports LANTAVIA.Enums
@@ -40,7 +39,7 @@ Public Class clsManageParameters
 
         Dim lstValues As New List(Of Object)({"@LanguageID", lLanguageID, "@Param", sParam})
         lstValues.AddRange(oNamesAndValues)
-        Dim dtbParams As DataTable = GetDataTable(sSQL, lstValues.ToArray)
+        Dim dtbParams As DataTable = CentralHandlerLibrary.Handler.GetDataTable(CentralHandler.DatabaseObject, sSQL, lstValues.ToArray)
 
         dtbParams.Columns("Code").ReadOnly = False
         dtbParams.Columns("Description").ReadOnly = False
@@ -52,29 +51,6 @@ Public Class clsManageParameters
         dtbParams.Columns.Remove("ML_Description")
         dtbParams.AcceptChanges()
         Return dtbParams
-    End Function
-
-    Private Function GetDataTable(ByVal sSQL As String, ByVal oNamesAndValues() As Object) As DataTable
-        Dim conDB As DbConnection = CType(CentralHandler.DatabaseObject.GetNewConnection(), DbConnection)
-        Try
-            If conDB.State <> ConnectionState.Open Then conDB.Open()
-            Using cmdQuery As DbCommand = conDB.CreateCommand()
-                cmdQuery.CommandText = sSQL
-                For i As Integer = 0 To oNamesAndValues.Length - 2 Step 2
-                    Dim prmValue As DbParameter = cmdQuery.CreateParameter()
-                    prmValue.ParameterName = CStr(oNamesAndValues(i))
-                    prmValue.Value = If(oNamesAndValues(i + 1), DBNull.Value)
-                    cmdQuery.Parameters.Add(prmValue)
-                Next
-                Dim dtbResult As New DataTable("Table")
-                Using rdrRows As DbDataReader = cmdQuery.ExecuteReader()
-                    dtbResult.Load(rdrRows)
-                End Using
-                Return dtbResult
-            End Using
-        Finally
-            conDB.Dispose()
-        End Try
     End Function
 
     ''' <summary>
@@ -257,7 +233,7 @@ Public Class clsManageParameters
         Try
             SyncLock _dicFieldCounts
                 If _dicFieldCounts.Count = 0 Then
-                    Dim dtbColumns As DataTable = GetDataTable("SELECT * FROM [Param] WHERE 1 = 0", New Object() {})
+                    Dim dtbColumns As DataTable = CentralHandlerLibrary.Handler.GetDataTable(CentralHandler.DatabaseObject, "SELECT * FROM [Param] WHERE 1 = 0", New Object() {})
                     For Each sField As String In {"NumField", "TextField", "FlagField", "DateField"}
                         _dicFieldCounts(sField) = dtbColumns.Columns.Cast(Of DataColumn).Count(Function(dclColumn) dclColumn.ColumnName.StartsWith(sField, StringComparison.OrdinalIgnoreCase))
                     Next
@@ -343,7 +319,7 @@ Public Class clsManageParameters
         Try
             Dim typTable As cls_Param = GetParamClass("REFERENCE_TABLE", lReferenceTableID)
             If typTable.ID = 0 OrElse typTable.Code = "" Then Exit Sub
-            Dim dtbRow As DataTable = GetDataTable("SELECT [Code], [Description] FROM [" & typTable.Code.Replace("]", "]]") & "] WHERE [ID] = @ID",
+            Dim dtbRow As DataTable = CentralHandlerLibrary.Handler.GetDataTable(CentralHandler.DatabaseObject, "SELECT [Code], [Description] FROM [" & typTable.Code.Replace("]", "]]") & "] WHERE [ID] = @ID",
                                                    New Object() {"@ID", CLng(txtOutput.ID)})
             If dtbRow.Rows.Count = 0 Then Exit Sub
             txtOutput.Code = dtbRow.Rows(0)("Code").ToString
