@@ -14,9 +14,6 @@ Public Class StandInCommand
     Private ReadOnly _cmdParameters As New SqliteCommand()
     Private _sCommandText As String = ""
 
-    Public Sub New()
-    End Sub
-
     Public Sub New(ByVal sCommandText As String, ByVal conConnection As StandInConnection)
         _sCommandText = sCommandText
         _conConnection = conConnection

@@ -9,8 +9,6 @@
 Public NotInheritable Class StandInFactory
     Inherits DbProviderFactory
 
-    Public Const InvariantName As String = "LANTAVIA.SqlStandIn"
-
     Public Shared ReadOnly Instance As New StandInFactory()
 
     Private Sub New()
@@ -20,20 +18,8 @@ Public NotInheritable Class StandInFactory
         Return New StandInConnection()
     End Function
 
-    Public Overrides Function CreateCommand() As DbCommand
-        Return New StandInCommand()
-    End Function
-
-    Public Overrides Function CreateParameter() As DbParameter
-        Return New SqliteParameter()
-    End Function
-
     Public Overrides Function CreateDataAdapter() As DbDataAdapter
         Return New StandInDataAdapter()
-    End Function
-
-    Public Overrides Function CreateConnectionStringBuilder() As DbConnectionStringBuilder
-        Return New DbConnectionStringBuilder()
     End Function
 
 End Class
@@ -41,13 +27,6 @@ End Class
 ''' <summary>Fills DataSets through StandInCommand (the base adapter does the work).</summary>
 Public Class StandInDataAdapter
     Inherits DbDataAdapter
-
-    Public Sub New()
-    End Sub
-
-    Public Sub New(ByVal cmdSelect As StandInCommand)
-        SelectCommand = cmdSelect
-    End Sub
 
 End Class
 
