@@ -291,22 +291,9 @@ Friend Module SqlRewrites
                 If dicFunctions.TryGetValue(Unmask(mtcTry.Groups(1).Value, mskSQL).Trim("["c, "]"c, """"c), fncTry) Then mtcCall = mtcTry : fncCalled = fncTry
             Next
             If mtcCall Is Nothing Then Exit For
-            Dim lstArgs As New List(Of String)
-            Dim iDepth As Integer = 0
-            Dim iArgStart As Integer = mtcCall.Index + mtcCall.Length
-            Dim iClose As Integer = -1
-            For i As Integer = iArgStart To sText.Length - 1
-                If sText(i) = "("c Then
-                    iDepth += 1
-                ElseIf sText(i) = ")"c Then
-                    If iDepth = 0 Then iClose = i : Exit For
-                    iDepth -= 1
-                ElseIf sText(i) = ","c AndAlso iDepth = 0 Then
-                    lstArgs.Add(sText.Substring(iArgStart, i - iArgStart)) : iArgStart = i + 1
-                End If
-            Next
+            Dim iClose As Integer
+            Dim lstArgs As List(Of String) = SplitArguments(sText, mtcCall.Index + mtcCall.Length, iClose)
             If iClose < 0 Then Exit For
-            lstArgs.Add(sText.Substring(iArgStart, iClose - iArgStart))
             ' The expression's own literals and names join the statement's marks.
             Dim mskBody As MaskedSql = Mask(fncCalled.Body)
             Dim sBody As String = Regex.Replace(mskBody.Text, "([\x01\x02])(\d+)[\x01\x02]",
@@ -453,27 +440,32 @@ Friend Module SqlRewrites
             Next
             If mtcCall Is Nothing Then Exit Do
             iFrom = mtcCall.Index
-            Dim lstArgs As New List(Of String)
-            Dim iDepth As Integer = 0
-            Dim iArgStart As Integer = mtcCall.Index + mtcCall.Length
-            Dim iClose As Integer = -1
-            For i As Integer = iArgStart To sText.Length - 1
-                Select Case sText(i)
-                    Case "("c
-                        iDepth += 1
-                    Case ")"c
-                        If iDepth = 0 Then iClose = i : Exit For
-                        iDepth -= 1
-                    Case ","c
-                        If iDepth = 0 Then lstArgs.Add(sText.Substring(iArgStart, i - iArgStart)) : iArgStart = i + 1
-                End Select
-            Next
+            Dim iClose As Integer
+            Dim lstArgs As List(Of String) = SplitArguments(sText, mtcCall.Index + mtcCall.Length, iClose)
             If iClose < 0 Then Continue Do
-            lstArgs.Add(sText.Substring(iArgStart, iClose - iArgStart))
             Dim sNew As String = fnRewrite(lstArgs)
             If sNew IsNot Nothing Then sText = sText.Substring(0, mtcCall.Index) & sNew & sText.Substring(iClose + 1)
         Loop
         Return sText
+    End Function
+
+    ''' <summary>The top-level arguments of a call from iArgStart (just after its "("); iClose gets the position of its ")", -1 when it has none.</summary>
+    Private Function SplitArguments(ByVal sText As String, ByVal iArgStart As Integer, ByRef iClose As Integer) As List(Of String)
+        Dim lstArgs As New List(Of String)
+        Dim iDepth As Integer = 0
+        iClose = -1
+        For i As Integer = iArgStart To sText.Length - 1
+            If sText(i) = "("c Then
+                iDepth += 1
+            ElseIf sText(i) = ")"c Then
+                If iDepth = 0 Then iClose = i : Exit For
+                iDepth -= 1
+            ElseIf sText(i) = ","c AndAlso iDepth = 0 Then
+                lstArgs.Add(sText.Substring(iArgStart, i - iArgStart)) : iArgStart = i + 1
+            End If
+        Next
+        If iClose >= 0 Then lstArgs.Add(sText.Substring(iArgStart, iClose - iArgStart))
+        Return lstArgs
     End Function
 
     ''' <summary>Position of the first word matching sPattern at paren depth 0 from iStart, or -1; iLength gets its length.</summary>
