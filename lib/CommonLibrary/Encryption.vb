@@ -26,12 +26,7 @@ Public Class Encryption
     ''' <summary>Replaces sText with its encrypted Base64 form. False (sText unchanged) on failure.</summary>
     Public Function Encrypt(ByRef sText As String) As Boolean
         Try
-            Using aesCipher As Aes = Aes.Create()
-                Using ctfTransform As ICryptoTransform = aesCipher.CreateEncryptor(_bytKey, _bytIV)
-                    Dim bytPlain() As Byte = Encoding.UTF8.GetBytes(If(sText, ""))
-                    sText = Convert.ToBase64String(ctfTransform.TransformFinalBlock(bytPlain, 0, bytPlain.Length))
-                End Using
-            End Using
+            sText = Convert.ToBase64String(Transform(Encoding.UTF8.GetBytes(If(sText, "")), True))
             Return True
         Catch ex As Exception
             _sErrorMessage = ex.Message
@@ -45,17 +40,21 @@ Public Class Encryption
     ''' </summary>
     Public Function Decrypt(ByRef sText As String) As Boolean
         Try
-            Using aesCipher As Aes = Aes.Create()
-                Using ctfTransform As ICryptoTransform = aesCipher.CreateDecryptor(_bytKey, _bytIV)
-                    Dim bytCipher() As Byte = Convert.FromBase64String(If(sText, ""))
-                    sText = Encoding.UTF8.GetString(ctfTransform.TransformFinalBlock(bytCipher, 0, bytCipher.Length))
-                End Using
-            End Using
+            sText = Encoding.UTF8.GetString(Transform(Convert.FromBase64String(If(sText, "")), False))
             Return True
         Catch ex As Exception
             _sErrorMessage = ex.Message
             Return False
         End Try
+    End Function
+
+    ''' <summary>bytInput through the cipher's encryptor (bEncrypt) or its decryptor.</summary>
+    Private Function Transform(ByVal bytInput() As Byte, ByVal bEncrypt As Boolean) As Byte()
+        Using aesCipher As Aes = Aes.Create()
+            Using ctfTransform As ICryptoTransform = If(bEncrypt, aesCipher.CreateEncryptor(_bytKey, _bytIV), aesCipher.CreateDecryptor(_bytKey, _bytIV))
+                Return ctfTransform.TransformFinalBlock(bytInput, 0, bytInput.Length)
+            End Using
+        End Using
     End Function
 
     ''' <summary>Replaces sText with its SHA-256 hash as lower-case hex.</summary>
