@@ -21,13 +21,6 @@ Public Class StandInConnection
         StandInFunctions.Register()
     End Sub
 
-    Public Sub New()
-    End Sub
-
-    Public Sub New(ByVal sConnectionString As String)
-        ConnectionString = sConnectionString
-    End Sub
-
     Friend ReadOnly Property InnerConnection As SqliteConnection
         Get
             Return _conInner
