@@ -14,8 +14,8 @@ Friend Module StandInFunctions
         If _bRegistered Then Return
         _bRegistered = True
         For Each typFunction As Type In {GetType(FnGetDate), GetType(FnNow), GetType(FnDateAdd), GetType(FnDateDiff), GetType(FnDatePart),
-                                         GetType(FnYear), GetType(FnMonth), GetType(FnDay), GetType(FnLen), GetType(FnCharIndex),
-                                         GetType(FnLeft), GetType(FnRight), GetType(FnDate), GetType(FnDateTime), GetType(FnNewId), GetType(FnServerProperty), GetType(FnLike)}
+                                         GetType(FnYear), GetType(FnMonth), GetType(FnDay),
+                                         GetType(FnRight), GetType(FnDate), GetType(FnDateTime), GetType(FnServerProperty), GetType(FnLike)}
             SqliteFunction.RegisterFunction(typFunction)
         Next
     End Sub
@@ -167,39 +167,6 @@ Friend Module StandInFunctions
         End Function
     End Class
 
-    ''' <summary>LEN ignores trailing spaces, as in SQL Server.</summary>
-    <SqliteFunction(Name:="LEN", Arguments:=1, FuncType:=FunctionType.Scalar)>
-    Public Class FnLen
-        Inherits StandInFunction
-        Protected Overrides Function Compute(args() As Object) As Object
-            If args(0) Is DBNull.Value Then Return DBNull.Value
-            Return CLng(Convert.ToString(args(0), CultureInfo.InvariantCulture).TrimEnd(" "c).Length)
-        End Function
-    End Class
-
-    ''' <summary>CHARINDEX(find, text[, start]): 1-based position, 0 when absent; case-insensitive like the default collation.</summary>
-    <SqliteFunction(Name:="CHARINDEX", Arguments:=-1, FuncType:=FunctionType.Scalar)>
-    Public Class FnCharIndex
-        Inherits StandInFunction
-        Protected Overrides Function Compute(args() As Object) As Object
-            If args.Length < 2 OrElse args(0) Is DBNull.Value OrElse args(1) Is DBNull.Value Then Return DBNull.Value
-            Dim iStart As Integer = If(args.Length > 2, Math.Max(1, Convert.ToInt32(args(2))), 1)
-            Dim sText As String = Convert.ToString(args(1), CultureInfo.InvariantCulture)
-            If iStart > sText.Length Then Return 0L
-            Return CLng(sText.IndexOf(Convert.ToString(args(0), CultureInfo.InvariantCulture), iStart - 1, StringComparison.OrdinalIgnoreCase) + 1)
-        End Function
-    End Class
-
-    <SqliteFunction(Name:="T_LEFT", Arguments:=2, FuncType:=FunctionType.Scalar)>
-    Public Class FnLeft
-        Inherits StandInFunction
-        Protected Overrides Function Compute(args() As Object) As Object
-            If args(0) Is DBNull.Value OrElse args(1) Is DBNull.Value Then Return DBNull.Value
-            Dim sText As String = Convert.ToString(args(0), CultureInfo.InvariantCulture)
-            Return sText.Substring(0, Math.Max(0, Math.Min(sText.Length, Convert.ToInt32(args(1)))))
-        End Function
-    End Class
-
     <SqliteFunction(Name:="T_RIGHT", Arguments:=2, FuncType:=FunctionType.Scalar)>
     Public Class FnRight
         Inherits StandInFunction
@@ -228,14 +195,6 @@ Friend Module StandInFunctions
         Protected Overrides Function Compute(args() As Object) As Object
             Dim dtValue As DateTime
             Return If(ArgDate(args(0), dtValue), CObj(SqlRewrites.DateText(dtValue)), DBNull.Value)
-        End Function
-    End Class
-
-    <SqliteFunction(Name:="NEWID", Arguments:=0, FuncType:=FunctionType.Scalar)>
-    Public Class FnNewId
-        Inherits StandInFunction
-        Protected Overrides Function Compute(args() As Object) As Object
-            Return Guid.NewGuid().ToString().ToUpperInvariant()
         End Function
     End Class
 
