@@ -4,7 +4,7 @@
 ' forms), splitting of batches without semicolons, and the rewrites of one statement (TOP,
 ' alias = expression in a select list, ISNULL,
 ' @@IDENTITY/SCOPE_IDENTITY, @@ROWCOUNT, DATEADD/DATEDIFF/DATEPART parts, RIGHT, CONVERT/CAST
-' (to dates, DECIMAL(p, s) to text), + beside text, NOLOCK hints, DELETE without FROM, UPDATE/DELETE
+' (to dates, DECIMAL(p, s) to text), + beside text, DELETE without FROM, UPDATE/DELETE
 ' .. FROM .. JOIN, (SELECT) UNION (SELECT), CREATE TABLE identity keys, (MAX) and case-insensitive
 ' text; bit and datetime stay, as Mono.Data.Sqlite reads them as Boolean and DateTime). The
 ' functions SQLite lacks (GETDATE, Now, DATEADD, LIKE with [..] classes, ...) are in StandInFunctions;
@@ -329,8 +329,6 @@ Friend Module SqlRewrites
                               "FROM sqlite_master AS [M] JOIN pragma_table_info([M].[name]) AS [C] WHERE [M].[type] = 'table') AS columns", RX_OPT)
         ' SELECT alias = expression: SQLite reads a comparison.
         sText = RewriteSelectAliases(sText)
-        ' Table hints: WITH (NOLOCK), (NOLOCK).
-        sText = Regex.Replace(sText, "(\bWITH\s*)?\(\s*NOLOCK\s*\)", " ", RX_OPT)
         ' Last identity value of this connection.
         sText = Regex.Replace(sText, "@@IDENTITY\b|\bSCOPE_IDENTITY\s*\(\s*\)", "last_insert_rowid()", RX_OPT)
         ' Text + text: + beside a text literal joins strings (||), as it does in SQL Server.
@@ -340,7 +338,7 @@ Friend Module SqlRewrites
         ' ISNULL(a, b) is a keyword in SQLite: IFNULL does the same.
         sText = Regex.Replace(sText, "\bISNULL\s*\(", "IFNULL(", RX_OPT)
         ' The date part of DATEADD/DATEDIFF/DATEPART goes in as text to the stand-in's functions.
-        sText = Regex.Replace(sText, "\b(DATEADD|DATEDIFF|DATEPART|DATENAME)\s*\(\s*(\w+)\s*,", "$1('$2',", RX_OPT)
+        sText = Regex.Replace(sText, "\b(DATEADD|DATEDIFF|DATEPART)\s*\(\s*(\w+)\s*,", "$1('$2',", RX_OPT)
         ' RIGHT( is a join word in SQLite.
         sText = Regex.Replace(sText, "\bRIGHT\s*\((?!\s*SELECT\b)", "T_RIGHT(", RX_OPT)
         ' UPDATE t SET .. FROM t INNER JOIN .. and DELETE t FROM t JOIN ..: SQLite's own forms.
