@@ -3,11 +3,11 @@
 ' named here, and nothing else: masking of literals (N'..', [dbo]., Access #dates#, date literal
 ' forms), splitting of batches without semicolons, and the rewrites of one statement (TOP,
 ' alias = expression in a select list, ISNULL,
-' @@IDENTITY/SCOPE_IDENTITY, @@ROWCOUNT, DATEADD/DATEDIFF/DATEPART parts, RIGHT, CONVERT/CAST
+' @@IDENTITY/SCOPE_IDENTITY, @@ROWCOUNT, DATEADD/DATEDIFF/DATEPART parts, YEAR/MONTH/DAY, Now(), RIGHT, CONVERT/CAST
 ' (to dates, DECIMAL(p, s) to text), + beside text, DELETE without FROM, UPDATE/DELETE
 ' .. FROM .. JOIN, (SELECT) UNION (SELECT), CREATE TABLE identity keys, (MAX) and case-insensitive
 ' text; bit and datetime stay, as Mono.Data.Sqlite reads them as Boolean and DateTime). The
-' functions SQLite lacks (GETDATE, Now, DATEADD, LIKE with [..] classes, ...) are in StandInFunctions;
+' functions SQLite lacks (GETDATE, DATEADD, LIKE with [..] classes, ...) are in StandInFunctions;
 ' the scalar functions a schema script creates are put in place of their calls here.
 Imports System.Globalization
 Imports System.Text
@@ -339,6 +339,9 @@ Friend Module SqlRewrites
         sText = Regex.Replace(sText, "\bISNULL\s*\(", "IFNULL(", RX_OPT)
         ' The date part of DATEADD/DATEDIFF/DATEPART goes in as text to the stand-in's functions.
         sText = Regex.Replace(sText, "\b(DATEADD|DATEDIFF|DATEPART)\s*\(\s*(\w+)\s*,", "$1('$2',", RX_OPT)
+        ' YEAR(d), MONTH(d) and DAY(d) are DATEPART of that part; Access's Now() is GETDATE().
+        sText = Regex.Replace(sText, "\b(YEAR|MONTH|DAY)\s*\(", "DATEPART('$1',", RX_OPT)
+        sText = Regex.Replace(sText, "\bNOW\s*\(\s*\)", "GETDATE()", RX_OPT)
         ' RIGHT( is a join word in SQLite.
         sText = Regex.Replace(sText, "\bRIGHT\s*\((?!\s*SELECT\b)", "T_RIGHT(", RX_OPT)
         ' UPDATE t SET .. FROM t INNER JOIN .. and DELETE t FROM t JOIN ..: SQLite's own forms.

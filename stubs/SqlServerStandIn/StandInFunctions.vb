@@ -13,8 +13,7 @@ Friend Module StandInFunctions
     Friend Sub Register()
         If _bRegistered Then Return
         _bRegistered = True
-        For Each typFunction As Type In {GetType(FnGetDate), GetType(FnNow), GetType(FnDateAdd), GetType(FnDateDiff), GetType(FnDatePart),
-                                         GetType(FnYear), GetType(FnMonth), GetType(FnDay),
+        For Each typFunction As Type In {GetType(FnGetDate), GetType(FnDateAdd), GetType(FnDateDiff), GetType(FnDatePart),
                                          GetType(FnRight), GetType(FnDate), GetType(FnDateTime), GetType(FnServerProperty), GetType(FnLike)}
             SqliteFunction.RegisterFunction(typFunction)
         Next
@@ -59,15 +58,6 @@ Friend Module StandInFunctions
 
     <SqliteFunction(Name:="GETDATE", Arguments:=0, FuncType:=FunctionType.Scalar)>
     Public Class FnGetDate
-        Inherits StandInFunction
-        Protected Overrides Function Compute(args() As Object) As Object
-            Return SqlRewrites.DateText(DateTime.Now)
-        End Function
-    End Class
-
-    ''' <summary>Access's Now().</summary>
-    <SqliteFunction(Name:="NOW", Arguments:=0, FuncType:=FunctionType.Scalar)>
-    Public Class FnNow
         Inherits StandInFunction
         Protected Overrides Function Compute(args() As Object) As Object
             Return SqlRewrites.DateText(DateTime.Now)
@@ -137,33 +127,6 @@ Friend Module StandInFunctions
                 Case "millisecond" : Return CLng(dtValue.Millisecond)
                 Case Else : Return CLng(dtValue.Day)
             End Select
-        End Function
-    End Class
-
-    <SqliteFunction(Name:="YEAR", Arguments:=1, FuncType:=FunctionType.Scalar)>
-    Public Class FnYear
-        Inherits StandInFunction
-        Protected Overrides Function Compute(args() As Object) As Object
-            Dim dtValue As DateTime
-            Return If(ArgDate(args(0), dtValue), CObj(CLng(dtValue.Year)), DBNull.Value)
-        End Function
-    End Class
-
-    <SqliteFunction(Name:="MONTH", Arguments:=1, FuncType:=FunctionType.Scalar)>
-    Public Class FnMonth
-        Inherits StandInFunction
-        Protected Overrides Function Compute(args() As Object) As Object
-            Dim dtValue As DateTime
-            Return If(ArgDate(args(0), dtValue), CObj(CLng(dtValue.Month)), DBNull.Value)
-        End Function
-    End Class
-
-    <SqliteFunction(Name:="DAY", Arguments:=1, FuncType:=FunctionType.Scalar)>
-    Public Class FnDay
-        Inherits StandInFunction
-        Protected Overrides Function Compute(args() As Object) As Object
-            Dim dtValue As DateTime
-            Return If(ArgDate(args(0), dtValue), CObj(CLng(dtValue.Day)), DBNull.Value)
         End Function
     End Class
 
