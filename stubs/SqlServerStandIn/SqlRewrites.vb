@@ -3,11 +3,11 @@
 ' named here, and nothing else: masking of literals (N'..', [dbo]., Access #dates#, date literal
 ' forms), splitting of batches without semicolons, and the rewrites of one statement (TOP,
 ' alias = expression in a select list, ISNULL,
-' @@IDENTITY/SCOPE_IDENTITY, @@ROWCOUNT, DATEADD/DATEDIFF/DATEPART parts, LEFT/RIGHT, CONVERT/CAST
-' (to dates, DECIMAL(p, s) to text), + beside text, NOLOCK hints, DELETE without FROM, UPDATE/DELETE
+' @@IDENTITY/SCOPE_IDENTITY, @@ROWCOUNT, DATEADD/DATEDIFF/DATEPART parts, YEAR/MONTH/DAY, Now(), RIGHT, CONVERT/CAST
+' (to dates, DECIMAL(p, s) to text), + beside text, DELETE without FROM, UPDATE/DELETE
 ' .. FROM .. JOIN, (SELECT) UNION (SELECT), CREATE TABLE identity keys, (MAX) and case-insensitive
 ' text; bit and datetime stay, as Mono.Data.Sqlite reads them as Boolean and DateTime). The
-' functions SQLite lacks (GETDATE, Now, DATEADD, LEN, LIKE with [..] classes, ...) are in StandInFunctions;
+' functions SQLite lacks (GETDATE, DATEADD, LIKE with [..] classes, ...) are in StandInFunctions;
 ' the scalar functions a schema script creates are put in place of their calls here.
 Imports System.Globalization
 Imports System.Text
@@ -291,22 +291,9 @@ Friend Module SqlRewrites
                 If dicFunctions.TryGetValue(Unmask(mtcTry.Groups(1).Value, mskSQL).Trim("["c, "]"c, """"c), fncTry) Then mtcCall = mtcTry : fncCalled = fncTry
             Next
             If mtcCall Is Nothing Then Exit For
-            Dim lstArgs As New List(Of String)
-            Dim iDepth As Integer = 0
-            Dim iArgStart As Integer = mtcCall.Index + mtcCall.Length
-            Dim iClose As Integer = -1
-            For i As Integer = iArgStart To sText.Length - 1
-                If sText(i) = "("c Then
-                    iDepth += 1
-                ElseIf sText(i) = ")"c Then
-                    If iDepth = 0 Then iClose = i : Exit For
-                    iDepth -= 1
-                ElseIf sText(i) = ","c AndAlso iDepth = 0 Then
-                    lstArgs.Add(sText.Substring(iArgStart, i - iArgStart)) : iArgStart = i + 1
-                End If
-            Next
+            Dim iClose As Integer
+            Dim lstArgs As List(Of String) = SplitArguments(sText, mtcCall.Index + mtcCall.Length, iClose)
             If iClose < 0 Then Exit For
-            lstArgs.Add(sText.Substring(iArgStart, iClose - iArgStart))
             ' The expression's own literals and names join the statement's marks.
             Dim mskBody As MaskedSql = Mask(fncCalled.Body)
             Dim sBody As String = Regex.Replace(mskBody.Text, "([\x01\x02])(\d+)[\x01\x02]",
@@ -342,8 +329,6 @@ Friend Module SqlRewrites
                               "FROM sqlite_master AS [M] JOIN pragma_table_info([M].[name]) AS [C] WHERE [M].[type] = 'table') AS columns", RX_OPT)
         ' SELECT alias = expression: SQLite reads a comparison.
         sText = RewriteSelectAliases(sText)
-        ' Table hints: WITH (NOLOCK), (NOLOCK).
-        sText = Regex.Replace(sText, "(\bWITH\s*)?\(\s*NOLOCK\s*\)", " ", RX_OPT)
         ' Last identity value of this connection.
         sText = Regex.Replace(sText, "@@IDENTITY\b|\bSCOPE_IDENTITY\s*\(\s*\)", "last_insert_rowid()", RX_OPT)
         ' Text + text: + beside a text literal joins strings (||), as it does in SQL Server.
@@ -353,9 +338,12 @@ Friend Module SqlRewrites
         ' ISNULL(a, b) is a keyword in SQLite: IFNULL does the same.
         sText = Regex.Replace(sText, "\bISNULL\s*\(", "IFNULL(", RX_OPT)
         ' The date part of DATEADD/DATEDIFF/DATEPART goes in as text to the stand-in's functions.
-        sText = Regex.Replace(sText, "\b(DATEADD|DATEDIFF|DATEPART|DATENAME)\s*\(\s*(\w+)\s*,", "$1('$2',", RX_OPT)
-        ' LEFT( and RIGHT( are join words in SQLite.
-        sText = Regex.Replace(sText, "\b(LEFT|RIGHT)\s*\((?!\s*SELECT\b)", "T_$1(", RX_OPT)
+        sText = Regex.Replace(sText, "\b(DATEADD|DATEDIFF|DATEPART)\s*\(\s*(\w+)\s*,", "$1('$2',", RX_OPT)
+        ' YEAR(d), MONTH(d) and DAY(d) are DATEPART of that part; Access's Now() is GETDATE().
+        sText = Regex.Replace(sText, "\b(YEAR|MONTH|DAY)\s*\(", "DATEPART('$1',", RX_OPT)
+        sText = Regex.Replace(sText, "\bNOW\s*\(\s*\)", "GETDATE()", RX_OPT)
+        ' RIGHT( is a join word in SQLite.
+        sText = Regex.Replace(sText, "\bRIGHT\s*\((?!\s*SELECT\b)", "T_RIGHT(", RX_OPT)
         ' UPDATE t SET .. FROM t INNER JOIN .. and DELETE t FROM t JOIN ..: SQLite's own forms.
         sText = RewriteUpdateFrom(sText)
         sText = RewriteDeleteFrom(sText)
@@ -453,27 +441,32 @@ Friend Module SqlRewrites
             Next
             If mtcCall Is Nothing Then Exit Do
             iFrom = mtcCall.Index
-            Dim lstArgs As New List(Of String)
-            Dim iDepth As Integer = 0
-            Dim iArgStart As Integer = mtcCall.Index + mtcCall.Length
-            Dim iClose As Integer = -1
-            For i As Integer = iArgStart To sText.Length - 1
-                Select Case sText(i)
-                    Case "("c
-                        iDepth += 1
-                    Case ")"c
-                        If iDepth = 0 Then iClose = i : Exit For
-                        iDepth -= 1
-                    Case ","c
-                        If iDepth = 0 Then lstArgs.Add(sText.Substring(iArgStart, i - iArgStart)) : iArgStart = i + 1
-                End Select
-            Next
+            Dim iClose As Integer
+            Dim lstArgs As List(Of String) = SplitArguments(sText, mtcCall.Index + mtcCall.Length, iClose)
             If iClose < 0 Then Continue Do
-            lstArgs.Add(sText.Substring(iArgStart, iClose - iArgStart))
             Dim sNew As String = fnRewrite(lstArgs)
             If sNew IsNot Nothing Then sText = sText.Substring(0, mtcCall.Index) & sNew & sText.Substring(iClose + 1)
         Loop
         Return sText
+    End Function
+
+    ''' <summary>The top-level arguments of a call from iArgStart (just after its "("); iClose gets the position of its ")", -1 when it has none.</summary>
+    Private Function SplitArguments(ByVal sText As String, ByVal iArgStart As Integer, ByRef iClose As Integer) As List(Of String)
+        Dim lstArgs As New List(Of String)
+        Dim iDepth As Integer = 0
+        iClose = -1
+        For i As Integer = iArgStart To sText.Length - 1
+            If sText(i) = "("c Then
+                iDepth += 1
+            ElseIf sText(i) = ")"c Then
+                If iDepth = 0 Then iClose = i : Exit For
+                iDepth -= 1
+            ElseIf sText(i) = ","c AndAlso iDepth = 0 Then
+                lstArgs.Add(sText.Substring(iArgStart, i - iArgStart)) : iArgStart = i + 1
+            End If
+        Next
+        If iClose >= 0 Then lstArgs.Add(sText.Substring(iArgStart, iClose - iArgStart))
+        Return lstArgs
     End Function
 
     ''' <summary>Position of the first word matching sPattern at paren depth 0 from iStart, or -1; iLength gets its length.</summary>
