@@ -10,18 +10,7 @@ Imports LANTAVIA.Enums
 Public Class clsDistributions_Inventory
 
     Public Shared Function CancelJournal(ByVal typJournal As cls_FMS_JournalHeader, ByVal typConnection As IConnectionVars) As Boolean
-        Dim bResult As Boolean = False
-        Try
-            Dim dtsDocuments As DataSet = typConnection.dbcConnector.GetDataSet(" SELECT DISTINCT DocumentRefID FROM FMS_DistributionDetail WHERE JournalHeaderID = @JournalHeaderID", "Table", New Hashtable From {{"@JournalHeaderID", typJournal.ID}})
-            If typConnection.dbcConnector.DatasetIsEmpty(dtsDocuments) = TrueFalseErrorType.Error Then
-                typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
-                Return False
-            End If
-            bResult = True
-        Catch ex As Exception
-            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
-        End Try
-        Return bResult
+        Return clsDistributionDetailFunction.CancelJournal(typJournal, Nothing, typConnection)
     End Function
 
 End Class
