@@ -1,5 +1,3 @@
-Imports System.Data.Common
-
 ''' <summary>
 ''' The built-in inventory pricing module that clsDynamicPricing.GetDynamicPricing_Inventory
 ''' builds when no pricing library supplies an INVENTORY_PRICING type. GetPrice reads the latest
@@ -18,33 +16,29 @@ Public Class Inventory_Pricing
     Public Function GetPrice(ByVal typPricing As IMS_PricingDetail) As IMS_PricingResult Implements IInventory_Pricing.GetPrice
         Dim typResult As New IMS_PricingResult With {.ProductID = typPricing.ProductID, .ParamUOMID = typPricing.UnitOfMeasureID}
         Try
-            Using conn As DbConnection = _typConnection.dbcConnector.GetNewConnection()
-                If conn.State <> ConnectionState.Open Then conn.Open()
-                Using cmd As DbCommand = conn.CreateCommand()
-                    cmd.CommandText = "SELECT TOP 1 [Price], [EffectiveDate] FROM [ProductPriceLevel] " &
-                                      "WHERE [ProductID] = @ProductID AND [UOMID] = @UOMID AND [PriceLevelID] = @PriceLevelID AND [EffectiveDate] <= @PricingDate " &
-                                      "ORDER BY [EffectiveDate] DESC"
-                    AddParameter(cmd, "@ProductID", typPricing.ProductID)
-                    AddParameter(cmd, "@UOMID", typPricing.UnitOfMeasureID)
-                    AddParameter(cmd, "@PriceLevelID", typPricing.DebtorPricingGroupID)
-                    AddParameter(cmd, "@PricingDate", typPricing.PricingDate)
-                    Using rdr As DbDataReader = cmd.ExecuteReader()
-                        If rdr.Read() Then
-                            typResult.UnitPrice = CDec(Val(rdr("Price").ToString))
-                            typResult.ListPrice = typResult.UnitPrice
-                            typResult.SystemPrice = typResult.UnitPrice
-                            If Not IsDBNull(rdr("EffectiveDate")) Then
-                                typResult.UnitPriceEffectiveDate = CDate(rdr("EffectiveDate"))
-                                typResult.ListPriceEffectiveDate = typResult.UnitPriceEffectiveDate
-                            End If
-                            typResult.UnitPriceFound = True
-                            typResult.ListPriceFound = True
-                        Else
-                            typResult.Message = "No price level price for the product and unit of measure on " & typPricing.PricingDate.ToShortDateString
-                        End If
-                    End Using
-                End Using
-            End Using
+            Dim sSQL As String = "SELECT TOP 1 [Price], [EffectiveDate] FROM [ProductPriceLevel] " &
+                                 "WHERE [ProductID] = @ProductID AND [UOMID] = @UOMID AND [PriceLevelID] = @PriceLevelID AND [EffectiveDate] <= @PricingDate " &
+                                 "ORDER BY [EffectiveDate] DESC"
+            Dim dtsPrice As DataSet = _typConnection.dbcConnector.GetDataSet(sSQL, "Table", New Hashtable From {{"@ProductID", typPricing.ProductID}, {"@UOMID", typPricing.UnitOfMeasureID},
+                                                                                                               {"@PriceLevelID", typPricing.DebtorPricingGroupID}, {"@PricingDate", typPricing.PricingDate}})
+            Select Case _typConnection.dbcConnector.DatasetIsEmpty(dtsPrice)
+                Case TrueFalseErrorType.Error
+                    typResult.Message = _typConnection.dbcConnector.GetErrorException.Message
+                    _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, _typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                Case TrueFalseErrorType.False
+                    Dim drwPrice As DataRow = dtsPrice.Tables(0).Rows(0)
+                    typResult.UnitPrice = CDec(Val(drwPrice("Price").ToString))
+                    typResult.ListPrice = typResult.UnitPrice
+                    typResult.SystemPrice = typResult.UnitPrice
+                    If Not IsDBNull(drwPrice("EffectiveDate")) Then
+                        typResult.UnitPriceEffectiveDate = CDate(drwPrice("EffectiveDate"))
+                        typResult.ListPriceEffectiveDate = typResult.UnitPriceEffectiveDate
+                    End If
+                    typResult.UnitPriceFound = True
+                    typResult.ListPriceFound = True
+                Case Else
+                    typResult.Message = "No price level price for the product and unit of measure on " & typPricing.PricingDate.ToShortDateString
+            End Select
             typResult.TotalAmount = typResult.UnitPrice * IIf(typPricing.Qty = 0, 1, typPricing.Qty)
         Catch ex As Exception
             typResult.Message = ex.Message
@@ -52,12 +46,5 @@ Public Class Inventory_Pricing
         End Try
         Return typResult
     End Function
-
-    Private Shared Sub AddParameter(ByVal cmd As DbCommand, ByVal sName As String, ByVal objValue As Object)
-        Dim prm As DbParameter = cmd.CreateParameter()
-        prm.ParameterName = sName
-        prm.Value = objValue
-        cmd.Parameters.Add(prm)
-    End Sub
 
 End Class
