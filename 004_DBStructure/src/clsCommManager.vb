@@ -14,10 +14,7 @@ Public Class clsCommManager
     End Enum
 
     Public Enum MessageType
-        Incoming = 0
-        Outgoing = 1
         Normal = 2
-        Warning = 3
         [Error] = 4
     End Enum
 
