@@ -80,14 +80,19 @@ Public Class clsMELNEREX_Builder
 
     ''' <summary>Deletes the builder with its fields and views, in one transaction.</summary>
     Public Shared Function DeleteBuilder(ByVal lID As Long, ByVal typConnection As IConnectionVars) As Boolean
+        Return DeleteInTransaction(lID, {"DELETE FROM [MELNEREX_Builder_Field] WHERE [MELNEREXBuilderID] = @ID", "DELETE FROM [MELNEREX_Builder_View] WHERE [MELNEREXBuilderID] = @ID", "DELETE FROM [MELNEREX_Builder] WHERE [ID] = @ID"}, typConnection)
+    End Function
+
+    ''' <summary>Runs the statements, each taking lID as @ID, in one transaction; False (rolled back) when lID is not above 0 or a statement fails.</summary>
+    Friend Shared Function DeleteInTransaction(ByVal lID As Long, ByVal sStatements() As String, ByVal typConnection As IConnectionVars) As Boolean
         Dim bReturn As Boolean = False
         Try
             If lID <= 0 Then Return False
             Dim htParameters As New Hashtable From {{"@ID", lID}}
             bReturn = typConnection.dbcConnector.BeginTransaction()
-            If bReturn Then bReturn = typConnection.dbcConnector.ExecTransaction("DELETE FROM [MELNEREX_Builder_Field] WHERE [MELNEREXBuilderID] = @ID", htParameters)
-            If bReturn Then bReturn = typConnection.dbcConnector.ExecTransaction("DELETE FROM [MELNEREX_Builder_View] WHERE [MELNEREXBuilderID] = @ID", htParameters)
-            If bReturn Then bReturn = typConnection.dbcConnector.ExecTransaction("DELETE FROM [MELNEREX_Builder] WHERE [ID] = @ID", htParameters)
+            For Each sSQL As String In sStatements
+                If bReturn Then bReturn = typConnection.dbcConnector.ExecTransaction(sSQL, htParameters)
+            Next
             If bReturn Then bReturn = typConnection.dbcConnector.CommitTransaction()
             If Not bReturn Then
                 typConnection.dbcConnector.RollbackTransaction()

@@ -70,25 +70,7 @@ Public Class clsMELNEREX_Report
 
     ''' <summary>Deletes the report with its criteria and columns, in one transaction. Its builder stays.</summary>
     Public Shared Function DeleteReport(ByVal lID As Long, ByVal typConnection As IConnectionVars) As Boolean
-        Dim bReturn As Boolean = False
-        Try
-            If lID <= 0 Then Return False
-            Dim htParameters As New Hashtable From {{"@ID", lID}}
-            bReturn = typConnection.dbcConnector.BeginTransaction()
-            If bReturn Then bReturn = typConnection.dbcConnector.ExecTransaction("DELETE FROM [MELNEREX_Report_Criteria] WHERE [MELNEREXReportID] = @ID", htParameters)
-            If bReturn Then bReturn = typConnection.dbcConnector.ExecTransaction("DELETE FROM [MELNEREX_Report_Column] WHERE [MELNEREXReportID] = @ID", htParameters)
-            If bReturn Then bReturn = typConnection.dbcConnector.ExecTransaction("DELETE FROM [MELNEREX_Report] WHERE [ID] = @ID", htParameters)
-            If bReturn Then bReturn = typConnection.dbcConnector.CommitTransaction()
-            If Not bReturn Then
-                typConnection.dbcConnector.RollbackTransaction()
-                typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
-            End If
-        Catch ex As Exception
-            typConnection.dbcConnector.RollbackTransaction()
-            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
-            bReturn = False
-        End Try
-        Return bReturn
+        Return clsMELNEREX_Builder.DeleteInTransaction(lID, {"DELETE FROM [MELNEREX_Report_Criteria] WHERE [MELNEREXReportID] = @ID", "DELETE FROM [MELNEREX_Report_Column] WHERE [MELNEREXReportID] = @ID", "DELETE FROM [MELNEREX_Report] WHERE [ID] = @ID"}, typConnection)
     End Function
 
 End Class
