@@ -123,7 +123,7 @@ Public Class clsUser
                 sCondition &= " AND [Active] = @Active"
                 htParameters("@Active") = CInt(YesNoType.Yes)
             End If
-            Dim dtsData As DataSet = GetDataSet(GetSQL_User(typConnection, sCondition), htParameters, typConnection)
+            Dim dtsData As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_User(typConnection, sCondition), "Table", htParameters)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsData)
                 Case TrueFalseErrorType._Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
@@ -160,7 +160,7 @@ Public Class clsUser
                     sCondition = " WHERE [ID] = @SearchKey"
                     htParameters("@SearchKey") = lID
             End Select
-            Dim dsData As DataSet = GetDataSet(GetSQL_User(typConnection, sCondition), htParameters, typConnection)
+            Dim dsData As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_User(typConnection, sCondition), "Table", htParameters)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dsData)
                 Case TrueFalseErrorType._Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
@@ -177,30 +177,6 @@ Public Class clsUser
             chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
         Return False
-    End Function
-
-    ' The rows of a SELECT that takes user-typed values as the parameters of htParameters, on a
-    ' connection of its own (GetDataSet takes none); an error is thrown to the caller.
-    Private Shared Function GetDataSet(ByVal sSQL As String, ByVal htParameters As Hashtable, ByVal typConnection As IConnectionVars) As DataSet
-        Dim dtsReturn As New DataSet
-        Using cnnConnection As System.Data.Common.DbConnection = typConnection.dbcConnector.GetNewConnection()
-            If cnnConnection.State <> ConnectionState.Open Then cnnConnection.Open()
-            Using cmdCommand As System.Data.Common.DbCommand = cnnConnection.CreateCommand()
-                cmdCommand.CommandText = sSQL
-                For Each dicEntry As DictionaryEntry In htParameters
-                    Dim prmParameter As System.Data.Common.DbParameter = cmdCommand.CreateParameter()
-                    prmParameter.ParameterName = CStr(dicEntry.Key)
-                    prmParameter.Value = If(dicEntry.Value, DBNull.Value)
-                    cmdCommand.Parameters.Add(prmParameter)
-                Next
-                Dim dtbTable As New DataTable("Table")
-                Using rdrReader As System.Data.Common.DbDataReader = cmdCommand.ExecuteReader()
-                    dtbTable.Load(rdrReader)
-                End Using
-                dtsReturn.Tables.Add(dtbTable)
-            End Using
-        End Using
-        Return dtsReturn
     End Function
 
 End Class

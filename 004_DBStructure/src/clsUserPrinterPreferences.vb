@@ -14,8 +14,8 @@ Public Class clsUserPrinterPreferences
             Dim htParameters As New Hashtable
             htParameters.Add("UserID", typConnection.chlHandler.UserID)
             htParameters.Add("ReportItemID", lReportItemID)
-            Dim dtsPreference As DataSet = GetDataSet("SELECT TOP 1 [ID], [UserID], [ReportItemID], [Destination], [PrinterName] FROM [UserPrinterPreferences] " &
-                                                      "WHERE [UserID] = @UserID AND [ReportItemID] = @ReportItemID ORDER BY [ID]", htParameters, typConnection)
+            Dim dtsPreference As DataSet = typConnection.dbcConnector.GetDataSet("SELECT TOP 1 [ID], [UserID], [ReportItemID], [Destination], [PrinterName] FROM [UserPrinterPreferences] " &
+                                                      "WHERE [UserID] = @UserID AND [ReportItemID] = @ReportItemID ORDER BY [ID]", "Table", htParameters)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsPreference)
                 Case TrueFalseErrorType.None
                     With dtsPreference.Tables(0).Rows(0)
@@ -40,28 +40,6 @@ Public Class clsUserPrinterPreferences
     Public Shared Function GetPrinterPreference_ReportItem(ByVal eReportItem As enumLANTAVIAFormsReportItem, ByVal typConnection As IConnectionVars) As cls_UserPrinterPreferences
         Dim lReportItemID As Long = clsParamVar.GetID(typConnection, "LANTAVIA_FORMS_REPORT_ITEM", CInt(eReportItem), ReturnTypes.NumField1, False)
         Return GetPrinterPreference(lReportItemID, typConnection)
-    End Function
-
-    Private Shared Function GetDataSet(ByVal sSQL As String, ByVal htParameters As Hashtable, ByVal typConnection As IConnectionVars) As DataSet
-        Dim dtsReturn As New DataSet
-        Using cnnConnection As System.Data.Common.DbConnection = typConnection.dbcConnector.GetNewConnection()
-            Using cmdCommand As System.Data.Common.DbCommand = cnnConnection.CreateCommand()
-                cmdCommand.CommandText = sSQL
-                For Each dicEntry As DictionaryEntry In htParameters
-                    Dim prmParameter As System.Data.Common.DbParameter = cmdCommand.CreateParameter()
-                    prmParameter.ParameterName = "@" & CStr(dicEntry.Key)
-                    prmParameter.Value = dicEntry.Value
-                    cmdCommand.Parameters.Add(prmParameter)
-                Next
-                If cnnConnection.State <> ConnectionState.Open Then cnnConnection.Open()
-                Dim dtbTable As New DataTable("Table")
-                Using rdrReader As System.Data.Common.DbDataReader = cmdCommand.ExecuteReader()
-                    dtbTable.Load(rdrReader)
-                End Using
-                dtsReturn.Tables.Add(dtbTable)
-            End Using
-        End Using
-        Return dtsReturn
     End Function
 
 End Class

@@ -29,32 +29,20 @@ Public Class frmProductListPriceDateListing
     Private Sub frmProductListPriceDateListing_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             lstDates.Items.Clear()
-            Using cnnConnection As System.Data.Common.DbConnection = _typConnection.dbcConnector.GetNewConnection()
-                If cnnConnection.State <> ConnectionState.Open Then cnnConnection.Open()
-                Using cmdCommand As System.Data.Common.DbCommand = cnnConnection.CreateCommand()
-                    cmdCommand.CommandText = "SELECT DISTINCT [EffectiveDate] FROM [ProductPriceLevel] " &
-                                             "WHERE [ProductID] = @ProductID AND [UOMID] = @UOMID AND [EffectiveDate] <= @EffectiveDate ORDER BY [EffectiveDate] DESC"
-                    AddParameter(cmdCommand, "@ProductID", ProductID)
-                    AddParameter(cmdCommand, "@UOMID", UOMID)
-                    AddParameter(cmdCommand, "@EffectiveDate", EffectiveDate)
-                    Using rdrDates As System.Data.Common.DbDataReader = cmdCommand.ExecuteReader()
-                        Do While rdrDates.Read()
-                            If Not IsDBNull(rdrDates("EffectiveDate")) Then lstDates.Items.Add(CDate(rdrDates("EffectiveDate")))
-                        Loop
-                    End Using
-                End Using
-            End Using
+            Dim htParameters As New Hashtable From {{"@ProductID", ProductID}, {"@UOMID", UOMID}, {"@EffectiveDate", EffectiveDate}}
+            Dim dtsDates As DataSet = _typConnection.dbcConnector.GetDataSet("SELECT DISTINCT [EffectiveDate] FROM [ProductPriceLevel] " &
+                                                                             "WHERE [ProductID] = @ProductID AND [UOMID] = @UOMID AND [EffectiveDate] <= @EffectiveDate ORDER BY [EffectiveDate] DESC", "Table", htParameters)
+            If _typConnection.dbcConnector.DatasetIsEmpty(dtsDates) = TrueFalseErrorType.ErrorEncountered Then
+                _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, _typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                Exit Sub
+            End If
+            For Each drDate As DataRow In dtsDates.Tables(0).Rows
+                If Not IsDBNull(drDate("EffectiveDate")) Then lstDates.Items.Add(CDate(drDate("EffectiveDate")))
+            Next
             If lstDates.Items.Count > 0 Then lstDates.SelectedIndex = 0
         Catch ex As Exception
             _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
-    End Sub
-
-    Private Shared Sub AddParameter(ByVal cmdCommand As System.Data.Common.DbCommand, ByVal sName As String, ByVal oValue As Object)
-        Dim prmParameter As System.Data.Common.DbParameter = cmdCommand.CreateParameter()
-        prmParameter.ParameterName = sName
-        prmParameter.Value = oValue
-        cmdCommand.Parameters.Add(prmParameter)
     End Sub
 
     Private Sub lstDates_Format(ByVal sender As Object, ByVal e As System.Windows.Forms.ListControlConvertEventArgs) Handles lstDates.Format
