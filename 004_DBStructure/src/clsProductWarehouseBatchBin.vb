@@ -40,8 +40,9 @@ Public Class clsProductWarehouseBatchBin
         Return New cls_WMS_ProdWHBatchBin
     End Function
 
-    ' The WHERE of the row holding one key; a date of year 1 means none (NULL). Given htParameters,
-    ' the key's values go into it as parameters; else they stand in the text.
+    ' The WHERE of the row holding one key; a date of year 1900 or before means none (NULL), as
+    ' Date2SQL has it. Given htParameters, the key's values go into it as parameters; else they
+    ' stand in the text.
     Private Shared Function GetSQL_KeyCondition(ByVal lPrincipalID As Long, ByVal lProductID As Long, ByVal lWarehouseID As Long, ByVal lBinLocationID As Long,
                                                 ByVal sSerialBatch As String, ByVal lGradeID As Long, ByVal dteUseByDate As Date, ByVal dteMfgDate As Date,
                                                 ByVal lStockNotesID As Long, ByVal typConnection As IConnectionVars, Optional ByVal htParameters As Hashtable = Nothing) As String
@@ -57,8 +58,8 @@ Public Class clsProductWarehouseBatchBin
             htParameters("@StockNotesID") = lStockNotesID
             Dim sCondition As String = " WHERE [ProductID] = @ProductID AND [WarehouseID] = @WarehouseID AND [BinLocationID] = @BinLocationID"
             sCondition &= " AND [PrincipalID] = @PrincipalID AND [Serial_Batch] = @Serial_Batch AND [GradeID] = @GradeID"
-            sCondition &= If(dteUseByDate.Year > 1, " AND [UseByDate] = @UseByDate", " AND [UseByDate] IS NULL ")
-            sCondition &= If(dteMfgDate.Year > 1, " AND [MfgDate] = @MfgDate", " AND [MfgDate] IS NULL ")
+            sCondition &= If(dteUseByDate.Year > 1900, " AND [UseByDate] = @UseByDate", " AND [UseByDate] IS NULL ")
+            sCondition &= If(dteMfgDate.Year > 1900, " AND [MfgDate] = @MfgDate", " AND [MfgDate] IS NULL ")
             If lStockNotesID >= 0 Then sCondition &= " AND [StockNotesID] = @StockNotesID"
             Return sCondition
         End If
@@ -66,8 +67,8 @@ Public Class clsProductWarehouseBatchBin
         sSQL &= " AND [PrincipalID] = " & lPrincipalID
         sSQL &= " AND [Serial_Batch] = " & typConnection.dbcConnector.Str2SQL(If(sSerialBatch, ""))
         sSQL &= " AND [GradeID] = " & lGradeID
-        sSQL &= If(dteUseByDate.Year > 1, " AND [UseByDate] = " & typConnection.dbcConnector.Date2SQL(dteUseByDate), " AND [UseByDate] IS NULL ")
-        sSQL &= If(dteMfgDate.Year > 1, " AND [MfgDate] = " & typConnection.dbcConnector.Date2SQL(dteMfgDate), " AND [MfgDate] IS NULL ")
+        sSQL &= If(dteUseByDate.Year > 1900, " AND [UseByDate] = " & typConnection.dbcConnector.Date2SQL(dteUseByDate), " AND [UseByDate] IS NULL ")
+        sSQL &= If(dteMfgDate.Year > 1900, " AND [MfgDate] = " & typConnection.dbcConnector.Date2SQL(dteMfgDate), " AND [MfgDate] IS NULL ")
         If lStockNotesID >= 0 Then sSQL &= " AND [StockNotesID] = " & lStockNotesID
         Return sSQL
     End Function
@@ -93,8 +94,8 @@ Public Class clsProductWarehouseBatchBin
                                              ByVal dteMfgDate As Date, ByVal dteUseByDate As Date, ByVal typConnection As IConnectionVars) As cls_WMS_ProdWHBatchBin
         Dim sCondition As String = " WHERE [ProductID] = @ProductID AND [WarehouseID] = @WarehouseID AND [BinLocationID] = @BinLocationID" &
                                    " AND [GradeID] = @GradeID AND [Serial_Batch] = @Serial_Batch"
-        sCondition &= If(dteUseByDate.Year > 1, " AND [UseByDate] = @UseByDate", " AND [UseByDate] IS NULL ")
-        sCondition &= If(dteMfgDate.Year > 1, " AND [MfgDate] = @MfgDate", " AND [MfgDate] IS NULL ")
+        sCondition &= If(dteUseByDate.Year > 1900, " AND [UseByDate] = @UseByDate", " AND [UseByDate] IS NULL ")
+        sCondition &= If(dteMfgDate.Year > 1900, " AND [MfgDate] = @MfgDate", " AND [MfgDate] IS NULL ")
         Return GetFirst(sCondition, typConnection, New Hashtable From {{"@ProductID", lProductID}, {"@WarehouseID", lWarehouseID}, {"@BinLocationID", lBinLocationID}, {"@GradeID", lGradeID}, {"@Serial_Batch", If(sSerialBatch, "")},
                                                                     {"@UseByDate", If(dteUseByDate.Year > 1900, CObj(dteUseByDate), DBNull.Value)}, {"@MfgDate", If(dteMfgDate.Year > 1900, CObj(dteMfgDate), DBNull.Value)}})
     End Function
@@ -116,8 +117,8 @@ Public Class clsProductWarehouseBatchBin
             htParameters("@BinLocationID") = .BinLocationID
             htParameters("@GradeID") = .GradeID
             htParameters("@Serial_Batch") = If(.Serial_Batch, "")
-            htParameters("@UseByDate") = If(.UseByDate.Year > 1, CObj(.UseByDate), DBNull.Value)
-            htParameters("@MfgDate") = If(.MfgDate.Year > 1, CObj(.MfgDate), DBNull.Value)
+            htParameters("@UseByDate") = If(.UseByDate.Year > 1900, CObj(.UseByDate), DBNull.Value)
+            htParameters("@MfgDate") = If(.MfgDate.Year > 1900, CObj(.MfgDate), DBNull.Value)
             htParameters("@StockNotesID") = .StockNotesID
         End With
         Dim sSQL As String = " INSERT INTO [WMS_ProdWHBatchBin] ([PrincipalID], [ProductID], [WarehouseID], [BinLocationID], [GradeID], [Serial_Batch], [UseByDate], [MfgDate], " &
