@@ -164,9 +164,9 @@ Public Class clsPricingEffectiveDate
         Dim ciInvariant As System.Globalization.CultureInfo = System.Globalization.CultureInfo.InvariantCulture
         With typPED
             Return " UPDATE [PricingEffectiveDate] SET " &
-                   "  [EffectiveDate] = " & SQLDate(.EffectiveDate, typConnection) &
-                   ", [EndDate] = " & SQLDate(.EndDate, typConnection) &
-                   ", [ReviewDate] = " & SQLDate(.ReviewDate, typConnection) &
+                   "  [EffectiveDate] = " & typConnection.dbcConnector.Date2SQL(.EffectiveDate) &
+                   ", [EndDate] = " & typConnection.dbcConnector.Date2SQL(.EndDate) &
+                   ", [ReviewDate] = " & typConnection.dbcConnector.Date2SQL(.ReviewDate) &
                    ", [FixedValue] = " & .FixedValue.ToString(ciInvariant) &
                    ", [MinimumValue] = " & .MinimumValue.ToString(ciInvariant) &
                    ", [Active] = " & CInt(.Active) &
@@ -180,11 +180,6 @@ Public Class clsPricingEffectiveDate
                    ", [Comments] = " & typConnection.dbcConnector.Str2SQL(.Comments) &
                    " WHERE [ID] = " & .ID & vbNewLine
         End With
-    End Function
-
-    Private Shared Function SQLDate(ByVal dteValue As Date, ByVal typConnection As IConnectionVars) As String
-        If dteValue = Date.MinValue Then Return "NULL"
-        Return typConnection.dbcConnector.Date2SQL(dteValue)
     End Function
 
     ''' <summary>
@@ -208,7 +203,7 @@ Public Class clsPricingEffectiveDate
                     sbSQL.AppendLine(" DECLARE " & sPEDID & " AS Bigint ")
                     sbSQL.AppendLine(" INSERT INTO [PricingEffectiveDate] ([PricingHeaderID], [EffectiveDate], [EndDate], [ReviewDate], [FixedValue], [MinimumValue], [Active], [Notes], " &
                                      " [CreatedByID], [DateCreated], [UpdatedByID], [DateUpdated], [SupplierID], [ClaimAmount], [MaximumQtyTypeEnum], [MaximumQty], [Comments]) VALUES (" &
-                                     sHeaderID & ", " & SQLDate(.EffectiveDate, typConnection) & ", " & SQLDate(.EndDate, typConnection) & ", " & SQLDate(.ReviewDate, typConnection) & ", " &
+                                     sHeaderID & ", " & typConnection.dbcConnector.Date2SQL(.EffectiveDate) & ", " & typConnection.dbcConnector.Date2SQL(.EndDate) & ", " & typConnection.dbcConnector.Date2SQL(.ReviewDate) & ", " &
                                      .FixedValue.ToString(ciInvariant) & ", " & .MinimumValue.ToString(ciInvariant) & ", " & CInt(.Active) & ", " & typConnection.dbcConnector.Str2SQL(.Notes) & ", " &
                                      typConnection.chlHandler.UserID & ", GETDATE(), " & typConnection.chlHandler.UserID & ", GETDATE(), " & .SupplierID & ", " &
                                      .ClaimAmount.ToString(ciInvariant) & ", " & CInt(.MaximumQtyTypeEnum) & ", " & .MaximumQty.ToString(ciInvariant) & ", " & typConnection.dbcConnector.Str2SQL(.Comments) & ") ")

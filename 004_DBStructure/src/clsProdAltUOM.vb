@@ -153,7 +153,7 @@ Public Class clsProdAltUOM
                              New KeyValuePair(Of String, Object)("CommodityID", .CommodityID)}
                 lstValues.Add(New KeyValuePair(Of String, String)(kvp.Key, Str(CDbl(kvp.Value)).Trim))
             Next
-            lstValues.Add(New KeyValuePair(Of String, String)("ListPriceDate", If(.ListPriceDate = Date.MinValue, "NULL", typConnection.dbcConnector.Date2SQL(.ListPriceDate))))
+            lstValues.Add(New KeyValuePair(Of String, String)("ListPriceDate", typConnection.dbcConnector.Date2SQL(.ListPriceDate)))
             lstValues.Add(New KeyValuePair(Of String, String)("Description", typConnection.dbcConnector.Str2SQL(.Description)))
             lstValues.Add(New KeyValuePair(Of String, String)("PrincipalBarcode", typConnection.dbcConnector.Str2SQL(.PrincipalBarcode)))
             lstValues.Add(New KeyValuePair(Of String, String)("GTINBarcode", typConnection.dbcConnector.Str2SQL(.GTINBarcode)))
