@@ -54,20 +54,22 @@ Public Class clsSendSMS_Twilio
                     End Try
                 Next smsLogLine
 
-                sSQL = "UPDATE SMSLog SET LastUpdated = GetDate(), StatusID = " & CStr(clsParamVar.GetID(typConnection, "EMAILLOG_STATUS", 3, 4, False)) & " WHERE ID = " & Line.ID & vbCrLf
+                Dim htParameters As New Hashtable From {{"@LogStatusID", clsParamVar.GetID(typConnection, "EMAILLOG_STATUS", 3, 4, False)}, {"@LogID", Line.ID}, {"@ErrorMessage", sErrMsg},
+                                                        {"@LineStatusID", clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", If(bSend, 1, 5), 4, False)}}
+                sSQL = "UPDATE SMSLog SET LastUpdated = GetDate(), StatusID = @LogStatusID WHERE ID = @LogID" & vbCrLf
                 For Each smsLogLine As cls_SMSLogLine In Line.SMSLogLines
-                    sSQL &= "UPDATE SMSLogLine SET LastUpdated = GetDate(), StatusID = "
+                    sSQL &= "UPDATE SMSLogLine SET LastUpdated = GetDate(), StatusID = @LineStatusID"
                     If bSend Then
-                        sSQL &= CStr(clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", 1, 4, False))
-                        sSQL &= ", ExternalMessageID = " & typConnection.dbcConnector.Str2SQL(smsLogLine.ExternalMessageID)
+                        sSQL &= ", ExternalMessageID = @ExternalMessageID" & smsLogLine.ID
+                        htParameters("@ExternalMessageID" & smsLogLine.ID) = If(smsLogLine.ExternalMessageID, "")
                     Else
-                        sSQL &= CStr(clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", 5, 4, False))
-                        sSQL &= ", ErrorMessage = " & typConnection.dbcConnector.Str2SQL(sErrMsg)
+                        sSQL &= ", ErrorMessage = @ErrorMessage"
                     End If
-                    sSQL &= " WHERE ID = " & smsLogLine.ID & vbCrLf
+                    sSQL &= " WHERE ID = @LineID" & smsLogLine.ID & vbCrLf
+                    htParameters("@LineID" & smsLogLine.ID) = smsLogLine.ID
                 Next smsLogLine
 
-                If Not typConnection.dbcConnector.ExecSQL(sSQL) Then
+                If Not typConnection.dbcConnector.ExecSQL(sSQL, htParameters) Then
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
                 End If
 
