@@ -17,7 +17,8 @@ Public Class clsPriceLevel
         Return sSQL
     End Function
 
-    Private Shared Function YesNoOf(ByVal oValue As Object) As YesNoType
+    ''' <summary>An empty value reads as Yes, as the price level and pricing method grids show it.</summary>
+    Friend Shared Function YesNoOf(ByVal oValue As Object) As YesNoType
         If oValue Is Nothing OrElse IsDBNull(oValue) OrElse oValue.ToString = "" Then Return YesNoType.Yes
         If TypeOf oValue Is Boolean Then Return If(CBool(oValue), YesNoType.Yes, YesNoType.No)
         Return If(Val(oValue.ToString) <> 0, YesNoType.Yes, YesNoType.No)

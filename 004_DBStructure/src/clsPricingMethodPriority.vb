@@ -5,12 +5,6 @@
 ''' </summary>
 Public Class clsPricingMethodPriority
 
-    Private Shared Function YesNoOf(ByVal oValue As Object) As YesNoType
-        If oValue Is Nothing OrElse IsDBNull(oValue) OrElse oValue.ToString = "" Then Return YesNoType.Yes
-        If TypeOf oValue Is Boolean Then Return If(CBool(oValue), YesNoType.Yes, YesNoType.No)
-        Return If(Val(oValue.ToString) <> 0, YesNoType.Yes, YesNoType.No)
-    End Function
-
     Public Shared Function Populate_PricingMethodPriority(ByVal drRow As DataRow) As cls_PricingMethodPriority
         Dim typReturn As New cls_PricingMethodPriority
         With drRow
@@ -19,7 +13,7 @@ Public Class clsPricingMethodPriority
             typReturn.Description = .Item("Description").ToString
             typReturn.Priority = CLng(Val(.Item("Priority").ToString))
             typReturn.EnumID = CType(CInt(Val(.Item("EnumID").ToString)), EnumPricingMethodPriority)
-            If .Table.Columns.Contains("Active") Then typReturn.Active = YesNoOf(.Item("Active"))
+            If .Table.Columns.Contains("Active") Then typReturn.Active = clsPriceLevel.YesNoOf(.Item("Active"))
         End With
         Return typReturn
     End Function
