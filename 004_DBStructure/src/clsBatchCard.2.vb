@@ -616,40 +616,6 @@ Partial Public Class clsBatchCard
     Public Function GetDetails(ByRef lID As Long, ByRef sCode As String, ByRef sDescription As String,
                                ByVal sSearch1 As String, ByVal sSearch2 As String, ByVal eSearch As AdvancedTextBox.eSearchField,
                                ByVal chlHandler As CentralHandlerLibrary.Handler) As Boolean Implements AdvancedTextBox.iGetDetails.GetDetails
-        Try
-            Dim strSQLStatement As String = " SELECT "
-            If eSearch <> AdvancedTextBox.eSearchField.ID Then strSQLStatement += " TOP 2 "
-            strSQLStatement += " [VALLATRO_BatchCard].[ID], [VALLATRO_BatchCard].[BatchNumber] AS [Code], [VALLATRO_BatchCard].[BatchNumber] AS [Description] FROM [VALLATRO_BatchCard] "
-            Dim htParameters As New Hashtable
-            If eSearch = AdvancedTextBox.eSearchField.ID Then
-                strSQLStatement += " WHERE [VALLATRO_BatchCard].[ID] = @ID"
-                htParameters.Add("@ID", lID)
-            ElseIf eSearch = AdvancedTextBox.eSearchField.Code Then
-                strSQLStatement += " WHERE [VALLATRO_BatchCard].[BatchNumber] = @Code"
-                htParameters.Add("@Code", If(sCode, ""))
-            ElseIf eSearch = AdvancedTextBox.eSearchField.Description Then
-                strSQLStatement += " WHERE [VALLATRO_BatchCard].[BatchNumber] = @Description"
-                htParameters.Add("@Description", If(sDescription, ""))
-            Else
-                Return False
-            End If
-            Dim dtsDetails As DataSet = chlHandler.DatabaseObject.GetDataSet(strSQLStatement, "Table", htParameters)
-            Select Case chlHandler.DatabaseObject.DatasetIsEmpty(dtsDetails)
-                Case TrueFalseErrorType.ErrorOccurred
-                    chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, chlHandler.DatabaseObject.GetErrorException, MsgBoxStyle.Critical)
-                    Return False
-                Case TrueFalseErrorType.True
-                    Return False
-                Case TrueFalseErrorType.False
-                    If dtsDetails.Tables(0).Rows.Count > 1 Then Return False
-                    lID = CType(dtsDetails.Tables(0).Rows(0).Item("ID"), Long)
-                    sCode = dtsDetails.Tables(0).Rows(0).Item("Code").ToString
-                    sDescription = dtsDetails.Tables(0).Rows(0).Item("Description").ToString
-                    Return True
-            End Select
-        Catch ex As Exception
-            chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
-        End Try
-        Return False
+        Return clsCommonFunctions.GetDetail(lID, sCode, sDescription, eSearch, "VALLATRO_BatchCard", "BatchNumber", "BatchNumber", False, "", chlHandler)
     End Function
 End Class
