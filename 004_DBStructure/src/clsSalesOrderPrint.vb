@@ -406,7 +406,7 @@ Public Class clsSalesOrderPrint
                     bLoadRequired = True
                 Else
                     _lAltFieldID = lAltFieldID
-                    _typAltFormatLink = _typConnection.prmParameters.GetParamClass("ALT_SO_INVOICE_FORMAT_LINK", SearchParam_SortByTypes.NumField1, lAltFieldID)
+                    _typAltFormatLink = _typConnection.prmParameters.GetParamClass("ALT_SO_INVOICE_FORMAT_LINK", SearchParam_SortByTypes.Parm_Numfield_1, lAltFieldID)
                 End If
 
                 If _typAltFormatLink.ID = 0 Then
@@ -584,7 +584,7 @@ Public Class clsSalesOrderPrint
 
             ' This ID is compared with Type_InvCred to choose credit note titles and labels.
             If _lCreditNoteTypeID = 0 Then
-                _lCreditNoteTypeID = Val(_typConnection.prmParameters.GetParamID("INVOICE_RECORD_TYPE", SearchParam_Types.NumField1, eInvoiceRecordType.CreditNote, SearchParam_SortByTypes.Parm_ID))
+                _lCreditNoteTypeID = Val(_typConnection.prmParameters.GetParamID("INVOICE_RECORD_TYPE", SearchParam_Types.Parm_Numfield_1, eInvoiceRecordType.CreditNote, SearchParam_SortByTypes.Parm_ID))
             End If
 
             Dim lRoundingAcc As Long = Val(_typDefaultValueVar_POS.GetValue("GLACCOUNT_ROUNDING", EnumReturnValue.Value))
@@ -1416,7 +1416,7 @@ Public Class clsSalesOrderPrint
                                     End If
 
                                     lTaxID = .NumField8
-                                    decTaxPercetage = _typConnection.prmParameters.GetParamID("TAX", SearchParam_Types.Parm_Code, lTaxID, SearchParam_SortByTypes.NumField1)
+                                    decTaxPercetage = _typConnection.prmParameters.GetParamID("TAX", SearchParam_Types.Parm_Code, lTaxID, SearchParam_SortByTypes.Parm_Numfield_1)
 
                                     lProductID = CType(_typInvoice.InvoiceLines(_iLineCounter).NumField9, Int64)
                                     typProduct = clsProduct.GetProduct(_typConnection, lProductID, False, True)

@@ -240,7 +240,7 @@ Public Class clsSalesOrderPrinting : Implements IDisposable
             Call clsAddress.GetAddress(typConnection, _typSalesOrder.DestinationAddressID, _typDestAddress)
 
             _typDebtor = clsDebtor.GetDebtor(_typSalesOrder.CustomerID, typConnection, True, False)
-            _sTerms = typConnection.prmParameters.GetParamID("TRADING_TERMS", SearchParam_Types.Code_EqualTo, _typDebtor.TermsID, SearchParam_SortByTypes.Code)
+            _sTerms = typConnection.prmParameters.GetParamID("TRADING_TERMS", SearchParam_Types.Code, _typDebtor.TermsID, SearchParam_SortByTypes.SortCode)
 
             'Use the delivery date first, if it is blank use the despatch date
             _dteDateWanted = _typSalesOrder.DeliveryDate
@@ -648,7 +648,7 @@ Public Class clsSalesOrderPrinting : Implements IDisposable
             stbFooterTemplate.Replace("%AccountCode%",
                                       HttpUtility.HtmlEncode(_typSalesOrder.Customer.DebtorNo))
 
-            sSalesman = typConnection.prmParameters.GetParamID("SALESMAN", SearchParam_Types.Code_EqualTo, _typSalesOrder.SalesmanID, SearchParam_SortByTypes.SortName)
+            sSalesman = typConnection.prmParameters.GetParamID("SALESMAN", SearchParam_Types.Code, _typSalesOrder.SalesmanID, SearchParam_SortByTypes.SortName)
 
             stbFooterTemplate.Replace("%SalesmanName%",
                                       HttpUtility.HtmlEncode(sSalesman))

@@ -43,7 +43,7 @@ Partial Public Class clsTMSPOD
 
             ' In this param class, Description holds the sender address and TextField1 holds the
             ' alert type passed to clsMail.
-            typEmailSetup = typConnection.prmParameters.GetParamClass("EMAIL_SETUP", SearchParam_SortByTypes.TextField1, lngEmailType)
+            typEmailSetup = typConnection.prmParameters.GetParamClass("EMAIL_SETUP", SearchParam_SortByTypes.Sort_ByTextField1, lngEmailType)
             strSenderFromEmailAddress = typEmailSetup.Description
             strTypeofAlerts = typEmailSetup.TextField1
 

@@ -265,7 +265,7 @@ Partial Public Class clsTMS_Manifest
     Try
       ' Maps the enum value to a MANIFEST_STATUS parameter ID through its sort code. Returns 0 if
       ' the lookup throws.
-      lReturn = typConnection.prmParameters.GetParamID("MANIFEST_STATUS", SearchParam_Types.AnyID, eManifestStatus, SearchParam_SortByTypes.Code)
+      lReturn = typConnection.prmParameters.GetParamID("MANIFEST_STATUS", SearchParam_Types.AnyID, eManifestStatus, SearchParam_SortByTypes.SortCode)
     Catch ex As Exception
       typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex)
       Return lReturn

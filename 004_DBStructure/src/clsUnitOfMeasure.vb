@@ -314,12 +314,12 @@ Public Class clsUnitOfMeasure
             ' of 0 is tried again on the next call.
             If _lKGUOMID = 0 Then
                 _lKGTypeID = typConnection.prmParameters.GetParamID("UOM_TYPE", SearchParam_Types.ParamCodeParamDesc,
-                                             eUOMType.Weight_KG, SearchParam_SortByTypes.Code)
+                                             eUOMType.Weight_KG, SearchParam_SortByTypes.ParamCode)
 
                 ' Depends on _lKGTypeID from the previous step, so the order of the two
                 ' lookups matters.
                 _lKGUOMID = typConnection.prmParameters.GetParamID("UNIT_OF_MEASURE", SearchParam_Types.ParamCodeParamDesc,
-                                             _lKGTypeID, SearchParam_SortByTypes.Code)
+                                             _lKGTypeID, SearchParam_SortByTypes.ParamCode)
             End If
         Catch excError As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, excError)

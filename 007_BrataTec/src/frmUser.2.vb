@@ -66,7 +66,7 @@ Partial Public Class frmUser
         Try
 
             'Instantiate Lock Type
-            _lLockTypeID = gtypConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", SearchParam_Types.NumField1, 228, SearchParam_SortByTypes.ID)
+            _lLockTypeID = gtypConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", SearchParam_Types.enumParamId, 228, SearchParam_SortByTypes.enumNone)
 
 
             'Initialise Textboxes

@@ -957,13 +957,11 @@ namespace LANTAVIA.Enums
         prmDescription = ID, Code1 = ID, AbsoluteMatchCode = Code, OrderCodeNParamValue = Code,
         IntCode = NumField1, ByText = Code, ByTypeOther = ID, ByID = ID, HiddenValue = TextField1,
         ParaCode = Description, ListOrder = ID, eCODE = Code, FixedValue = ID,
-        SORT_STRING_PARAMVALUE = NumField1, SORT_STRING_PARAMDESCRIPTION = Description,
         Sort_ByTextField1 = TextField1, Parm_ID = ID, structorder = ID, ParamNum_Field = ID,
         ParamID_Field = Code, eSearchByCode = Description, eSearchByID = Code, ChlHandlerPolicy = ID,
         SortByCode = ID, DisplayOrder = ID, ValueField = Code, SortByDescription = ID,
         SPST_ENUMVAR = ID, SPT_DESCBYNAME = Description, sb_Default = ID, eSortText = Description,
-        ParentID = ID, Paramater_Value_TEXTFIELD3 = TextField3,
-        Paramater_Value_DESCRIPTION = Description, Default = TextField1, Value_ = NumField1,
+        ParentID = ID, Default = TextField1, Value_ = NumField1,
         SPST_None = Description, Both = NumField1, TranslatedValue = Description, sortNone = ID,
         TRANSTYPE = ID, SortByID = NumField1, enumNone = ID
     }
@@ -1004,7 +1002,7 @@ namespace LANTAVIA.Enums
         ParamCodeParamDesc = NumField1, Name = Code_EqualTo, Code = Code_EqualTo, XML = NumField1,
         eSearchBy_Type = NumField1, type_Num1Field = NumField1, ExactMatch = Code_EqualTo,
         Prompt = NumField1, eSubModule = NumField1, Numeric = NumField1,
-        SEARCHPARAM_STRING = Code_EqualTo, RecordLock = NumField1, Exclusively = Code_EqualTo,
+        RecordLock = NumField1, Exclusively = Code_EqualTo,
         ByParamValue = NumField1, eSearchBy_ID = ID, Contains = Code_EqualTo,
         SP_COMPARISONTYPE_ID = ID, SPT_PARAMVAR = NumField1, ID_CODE_FIELDS = ID, Code_1 = NumField1,
         Keyword = Code_EqualTo, ParamText = Code_EqualTo, Details = Code_EqualTo,
