@@ -43,39 +43,39 @@ Public Class clsConsignmentFinancialStatusVar
                 ' an empty string.
                 If .Count = 1 Then
                     Select Case eReturnField
-                        Case LANTAVIA.Enums.ReturnTypes.Description
+                        Case LANTAVIA.Enums.ReturnTypes.description
                             returnString = .Item(0).Item("Description").ToString
                         Case LANTAVIA.Enums.ReturnTypes.ID
                             returnString = .Item(0).Item("ID").ToString
-                        Case LANTAVIA.Enums.ReturnTypes.NumField1
+                        Case LANTAVIA.Enums.ReturnTypes.numfield1
                             returnString = .Item(0).Item("NumField1").ToString
-                        Case LANTAVIA.Enums.ReturnTypes.NumField2
+                        Case LANTAVIA.Enums.ReturnTypes.numfield2
                             returnString = .Item(0).Item("NumField2").ToString
-                        Case LANTAVIA.Enums.ReturnTypes.NumField3
+                        Case LANTAVIA.Enums.ReturnTypes.numfield3
                             returnString = .Item(0).Item("NumField3").ToString
-                        Case LANTAVIA.Enums.ReturnTypes.NumField4
+                        Case LANTAVIA.Enums.ReturnTypes.numfield4
                             returnString = .Item(0).Item("NumField4").ToString
-                        Case LANTAVIA.Enums.ReturnTypes.NumField5
+                        Case LANTAVIA.Enums.ReturnTypes.numfield5
                             returnString = .Item(0).Item("NumField5").ToString
-                        Case LANTAVIA.Enums.ReturnTypes.FlagField1
+                        Case LANTAVIA.Enums.ReturnTypes.flagfield1
                             returnString = .Item(0).Item("FlagField1").ToString
-                        Case LANTAVIA.Enums.ReturnTypes.FlagField2
+                        Case LANTAVIA.Enums.ReturnTypes.flagfield2
                             returnString = .Item(0).Item("FlagField2").ToString
-                        Case LANTAVIA.Enums.ReturnTypes.FlagField3
+                        Case LANTAVIA.Enums.ReturnTypes.flagfield3
                             returnString = .Item(0).Item("FlagField3").ToString
-                        Case LANTAVIA.Enums.ReturnTypes.FlagField4
+                        Case LANTAVIA.Enums.ReturnTypes.flagfield4
                             returnString = .Item(0).Item("FlagField4").ToString
-                        Case LANTAVIA.Enums.ReturnTypes.FlagField5
+                        Case LANTAVIA.Enums.ReturnTypes.flagfield5
                             returnString = .Item(0).Item("FlagField5").ToString
-                        Case LANTAVIA.Enums.ReturnTypes.TextField1
+                        Case LANTAVIA.Enums.ReturnTypes.textfield1
                             returnString = .Item(0).Item("TextField1").ToString
-                        Case LANTAVIA.Enums.ReturnTypes.TextField2
+                        Case LANTAVIA.Enums.ReturnTypes.textfield2
                             returnString = .Item(0).Item("TextField2").ToString
-                        Case LANTAVIA.Enums.ReturnTypes.TextField3
+                        Case LANTAVIA.Enums.ReturnTypes.textfield3
                             returnString = .Item(0).Item("TextField3").ToString
-                        Case LANTAVIA.Enums.ReturnTypes.TextField4
+                        Case LANTAVIA.Enums.ReturnTypes.textfield4
                             returnString = .Item(0).Item("TextField4").ToString
-                        Case LANTAVIA.Enums.ReturnTypes.TextField5
+                        Case LANTAVIA.Enums.ReturnTypes.textfield5
                             returnString = .Item(0).Item("TextField5").ToString
                     End Select
                 End If

@@ -354,11 +354,11 @@ Public Class clsConsignmentRevenue
 
             For Each typStructure In lstReturn
                 typStructure._DepotDesc = clsTMS_Depot.GetTMS_Depot(typStructure.DepotID, typConnection, True).Name
-                typStructure._LineTypeDesc = clsParamVar.GetValue(typConnection, "REVENUE_TYPE", LANTAVIA.Enums.ReturnTypes.ID, typStructure.LineTypeID, LANTAVIA.Enums.ReturnTypes.Description, False, False)
+                typStructure._LineTypeDesc = clsParamVar.GetValue(typConnection, "REVENUE_TYPE", LANTAVIA.Enums.ReturnTypes.ID, typStructure.LineTypeID, LANTAVIA.Enums.ReturnTypes.DESCRIPTION, False, False)
                 ' CLng throws when the ENUM value of the REVENUE_TYPE entry is not numeric, which
                 ' ends the loop.
                 typStructure._LineTypeEnum = CLng(clsParamVar.GetValue(typConnection, "REVENUE_TYPE", LANTAVIA.Enums.ReturnTypes.ID, typStructure.LineTypeID, LANTAVIA.Enums.ReturnTypes.NumField1, False, False))
-                typStructure._RevenueClassificationDesc = clsParamVar.GetValue(typConnection, "REVENUE_CLASSIFICATION", LANTAVIA.Enums.ReturnTypes.ID, typStructure.RevenueClassificationID, LANTAVIA.Enums.ReturnTypes.Description, False, False)
+                typStructure._RevenueClassificationDesc = clsParamVar.GetValue(typConnection, "REVENUE_CLASSIFICATION", LANTAVIA.Enums.ReturnTypes.ID, typStructure.RevenueClassificationID, LANTAVIA.Enums.ReturnTypes.DESCRIPTION, False, False)
             Next
 
         Catch e As Exception

@@ -199,7 +199,7 @@ Partial Public Class clsCustomerOrder
                                                                      , "CHARGE_TYPE_FEATURES" _
                                                                      , ReturnTypes.ID _
                                                                      , typCustomerOrder.ChargeTypeID _
-                                                                     , ReturnTypes.ID _
+                                                                     , ReturnTypes.Id _
                                                                      , False _
                                                                      , False).ToString()
                 ' Val reads only the leading number in the text, and text that does not start

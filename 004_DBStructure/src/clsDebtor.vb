@@ -77,7 +77,7 @@ Public Class clsDebtor
                     ' Custom fields are loaded only when the Debtor default
                     ' USE_DEBTOR_CUSTOM_FIELDS equals the ID of Yes from clsYesNoVar. They are
                     ' loaded even when bLoadDebtorOnly is set.
-                    If use_debtor_custom_fields = clsYesNoVar.GetValue(typConnection, YesNoType.yes, ReturnTypes.ID) Then
+                    If use_debtor_custom_fields = clsYesNoVar.GetValue(typConnection, YesNoType.yes, ReturnTypes.Id) Then
                         typDebtor.CustomFields = clsDebtorCustomField.GetDebtorCustomFields("WHERE DebtorID = " & typDebtor.ID, typConnection)
                     End If
 

@@ -86,8 +86,8 @@ Public Class clsEmail_CRM_Notes
 
             ' Update the subject
             With typEmailLogLine
-                .StatusID = clsEmailLogLineStatusVar.GetValue(EnumEmailLogDetailStatus.New_, typConnection, ReturnTypes.ID)
-                .GroupStatusID = clsEmailLogLineStatusVar.GetValue(EnumEmailLogDetailStatus.New_, typConnection, ReturnTypes.ID)
+                .StatusID = clsEmailLogLineStatusVar.GetValue(EnumEmailLogDetailStatus.New_, typConnection, ReturnTypes.id)
+                .GroupStatusID = clsEmailLogLineStatusVar.GetValue(EnumEmailLogDetailStatus.New_, typConnection, ReturnTypes.id)
 
                 .Sender = typEmailTemplate.Sender
                 .BCC = typEmailTemplate.BCCEmail
@@ -96,7 +96,7 @@ Public Class clsEmail_CRM_Notes
                 ' CC comes from the manager's user record, not from the template's CCEmail.
                 .CC = typCCToUser.Email
 
-                .AddNewAddress(typSentToUser.Email, clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", EnumEmailLogDetailStatus.New_, ReturnTypes.ID, False))
+                .AddNewAddress(typSentToUser.Email, clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", EnumEmailLogDetailStatus.New_, ReturnTypes.id, False))
 
                 .RefNo = typNote.TxnNo
                 .Subject = typEmailTemplate.Subject

@@ -46,8 +46,8 @@ Public Class clsEmail_CreditorInvoice
                 ' "Credit <<invoiceno>>" with InvoiceNo "CN100" becomes "Credit CN100".
                 .Subject = Replace(.Subject, "<<INVOICENO>>", typCreditorInvoice.InvoiceNo, 1, -1, vbTextCompare)
                 .Subject = Replace(.Subject, "<<CREDITORCODE>>", typCreditor.Code, 1, -1, vbTextCompare)
-                .StatusID = clsEmailLogLineStatusVar.GetValue(EnumEmailLogDetailStatus.New_, typConnection, ReturnTypes.ID)
-                .GroupStatusID = clsEmailLogLineStatusVar.GetValue(EnumEmailLogDetailStatus.New_, typConnection, ReturnTypes.ID)
+                .StatusID = clsEmailLogLineStatusVar.GetValue(EnumEmailLogDetailStatus.New_, typConnection, ReturnTypes.id)
+                .GroupStatusID = clsEmailLogLineStatusVar.GetValue(EnumEmailLogDetailStatus.New_, typConnection, ReturnTypes.id)
                 .NumField1 = typCreditorInvoice.AdjustNoteFlag
                 ' GetMailAttachment later prints the PDF to the output folder under this name.
                 .TextField3 = strAttachment
@@ -64,7 +64,7 @@ Public Class clsEmail_CreditorInvoice
                 If typReceiver.EmailAddress.Trim = "" Then
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, New Exception(typConnection.chlHandler.GetMLMessage("EmailTemplate_36", {typCreditorInvoice.ID, typReceiver.EmailAddress})), vbCritical)
                 Else
-                    typEmailLogLine.AddNewAddress(typReceiver.EmailAddress, clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", EnumEmailLogDetailStatus.New_, ReturnTypes.ID, False))
+                    typEmailLogLine.AddNewAddress(typReceiver.EmailAddress, clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", EnumEmailLogDetailStatus.New_, ReturnTypes.id, False))
                 End If
             Next
 

@@ -89,8 +89,8 @@ Function_CleanUp:
                 ' Replaces every occurrence in any letter case.
                 .Subject = Replace(.Subject, "<<CUSTOMERREFERENCE>>", typCustomerOrder.CustomerReference, 1, -1, vbTextCompare)
 
-                .StatusID = clsEmailLogLineStatusVar.GetValue(EnumEmailLogDetailStatus.New_, typConnection, ReturnTypes.ID)
-                .GroupStatusID = clsEmailLogLineStatusVar.GetValue(EnumEmailLogDetailStatus.New_, typConnection, ReturnTypes.ID)
+                .StatusID = clsEmailLogLineStatusVar.GetValue(EnumEmailLogDetailStatus.New_, typConnection, ReturnTypes.id)
+                .GroupStatusID = clsEmailLogLineStatusVar.GetValue(EnumEmailLogDetailStatus.New_, typConnection, ReturnTypes.id)
                 .SendAsOneEmail = typEmailTemplate.SendAsOneEmail
             End With
 
@@ -100,7 +100,7 @@ Function_CleanUp:
             'Add the Email Receivers
             For Each typReceiver In typEmailReceivers
                 If typReceiver.EmailAddress.Trim <> "" Then
-                    typEmailLogLine.AddNewAddress(typReceiver.EmailAddress, clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", EnumEmailLogDetailStatus.New_, ReturnTypes.ID, False))
+                    typEmailLogLine.AddNewAddress(typReceiver.EmailAddress, clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", EnumEmailLogDetailStatus.New_, ReturnTypes.id, False))
                 End If
             Next
 

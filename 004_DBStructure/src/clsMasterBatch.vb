@@ -213,7 +213,7 @@ Public Class clsMasterBatch
                 If bMBProductIsRawMaterial Then
                     Dim sUOM As String
                     Dim decPreviousQty As Decimal
-                    sUOM = typConnection.prmParameters.GetParamID("UNIT_OF_MEASURE", SearchParam_Types.ID, typVALLATRO_MasterBatch.UOMID, SearchParam_SortByTypes.Code)
+                    sUOM = typConnection.prmParameters.GetParamID("UNIT_OF_MEASURE", SearchParam_Types.ID, typVALLATRO_MasterBatch.UOMID, SearchParam_SortByTypes.CODE)
                     For iCBCount As Integer = 0 To lstCapacityBreaches.Count - 1
                         If sCapacityMessage <> "" Then sCapacityMessage &= vbCrLf
                         sCapacityMessage &= lstCapacityBreaches(iCBCount).ErrorMessage & vbCrLf
@@ -256,7 +256,7 @@ Public Class clsMasterBatch
                     lstNewBCQty.Clear()
                     For iCBCount As Integer = 0 To lstCapacityBreaches.Count - 1
 
-                        sUOM = typConnection.prmParameters.GetParamID("UNIT_OF_MEASURE", SearchParam_Types.ID, lstCapacityBreaches(iCBCount).ProductUOMID, SearchParam_SortByTypes.Code)
+                        sUOM = typConnection.prmParameters.GetParamID("UNIT_OF_MEASURE", SearchParam_Types.ID, lstCapacityBreaches(iCBCount).ProductUOMID, SearchParam_SortByTypes.CODE)
 
                         Dim typProduct As cls_Product
                         typProduct = clsProduct.GetProduct(typConnection, lstCapacityBreaches(iCBCount).ProductID, False, True)

@@ -210,7 +210,7 @@ Partial Public Class clsNewPricingCodeVariables
                         _dicAllTableValues(eKey) = typSalesOrder.TransportModeID
                     Case enumPricingTableType.TransportContractor
                         _dicAllTableValues(eKey) = typSalesOrder.SubcontractorID
-                    Case enumPricingTableType.SubContractorZone
+                    Case enumPricingTableType.SubcontractorZone
                         _dicAllTableValues(eKey) = typSalesOrder._SubcontractorZoneID
                     Case enumPricingTableType.DateOfOrderLine
                         _dicAllTableValues(eKey) = 0

@@ -227,9 +227,9 @@ Public Class clsPricingCode
 			Dim lValue As String = ""
 			Select Case eFeatureFlag
 				Case enumPricingTableFeature.AllowBlanks
-					lValue = clsParamVar.GetValue(typConnection, "PRICING_CODE_TABLE_FEATURES", strSearch, ReturnTypes.NumField3)
+					lValue = clsParamVar.GetValue(typConnection, "PRICING_CODE_TABLE_FEATURES", strSearch, ReturnTypes.Numfield3)
 				Case enumPricingTableFeature.HideInactive
-					lValue = clsParamVar.GetValue(typConnection, "PRICING_CODE_TABLE_FEATURES", strSearch, ReturnTypes.NumField4)
+					lValue = clsParamVar.GetValue(typConnection, "PRICING_CODE_TABLE_FEATURES", strSearch, ReturnTypes.Numfield4)
 			End Select
 			' Val reads only a leading number, so an empty or non-numeric value gives 0 and
 			' the flag is False. Unknown leaves lValue empty, so it is always False.

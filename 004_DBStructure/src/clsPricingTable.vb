@@ -24,7 +24,7 @@ Public Class clsPricingTable
             Case enumPricingTableType.Sender, enumPricingTableType.Receiver : typGetDetails = New clsSenderReceiver
             Case enumPricingTableType.Principal : typGetDetails = New clsPrincipal
             Case enumPricingTableType.TransportContractor : typGetDetails = New clsSubcontractor
-            Case enumPricingTableType.SubContractorZone : typGetDetails = New clsTMS_SubcontractorZone
+            Case enumPricingTableType.SubcontractorZone : typGetDetails = New clsTMS_SubcontractorZone
             Case enumPricingTableType.Driver : typGetDetails = New clsDriver
             Case enumPricingTableType.Warehouse : typGetDetails = New clsWarehouse
             Case enumPricingTableType.Product : typGetDetails = New clsProduct

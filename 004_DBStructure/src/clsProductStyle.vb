@@ -247,7 +247,7 @@ Public Class clsProductStyle
             ' Generation only runs when the code was left blank and auto-generation is
             ' switched on. A code the user typed is always kept.
             If typProductStyle.Code = "" And bAutoGenerateStyleCode Then ' Generate Product Style Code for insert
-                Dim typParam As cls_Param = clsParamVar.GetClass(typConnection, "AUTO_NUMBER", ReturnTypes.Code, "PRODUCT", False)
+                Dim typParam As cls_Param = clsParamVar.GetClass(typConnection, "AUTO_NUMBER", ReturnTypes.CODE, "PRODUCT", False)
                 ' NumField2 of the PRODUCT auto-number parameter is the lower bound used in
                 ' both generators' WHERE clauses.
                 Dim lOriginalCode As Long = CLng(ManageParameters.clsParam.GetParam(typParam.ID, typParam.Param, CType(typConnection.chlHandler, Handler)).NumField2)
@@ -344,10 +344,10 @@ Public Class clsProductStyle
             Dim sbSQL As New Text.StringBuilder(sFormat)
             sbSQL.Replace("<<STYLE_CODE>>", typProductStyle.Code)
             sbSQL.Replace("<<STYLE_DESCRIPTION>>", typProductStyle.Description)
-            sbSQL.Replace("<<COLOUR_CODE>>", clsParamVar.GetValue(typConnection, "PRODUCT_COLOUR", ReturnTypes.ID, lColourID, ReturnTypes.Code, False, False))
-            sbSQL.Replace("<<COLOUR_DESCRIPTION>>", clsParamVar.GetValue(typConnection, "PRODUCT_COLOUR", ReturnTypes.ID, lColourID, ReturnTypes.Description, False, False))
-            sbSQL.Replace("<<SIZE_CODE>>", clsParamVar.GetValue(typConnection, "PRODUCT_SIZE", ReturnTypes.ID, lSizeID, ReturnTypes.Code, False, False))
-            sbSQL.Replace("<<SIZE_DESCRIPTION>>", clsParamVar.GetValue(typConnection, "PRODUCT_SIZE", ReturnTypes.ID, lSizeID, ReturnTypes.Description, False, False))
+            sbSQL.Replace("<<COLOUR_CODE>>", clsParamVar.GetValue(typConnection, "PRODUCT_COLOUR", ReturnTypes.ID, lColourID, ReturnTypes.CODE, False, False))
+            sbSQL.Replace("<<COLOUR_DESCRIPTION>>", clsParamVar.GetValue(typConnection, "PRODUCT_COLOUR", ReturnTypes.ID, lColourID, ReturnTypes.DESCRIPTION, False, False))
+            sbSQL.Replace("<<SIZE_CODE>>", clsParamVar.GetValue(typConnection, "PRODUCT_SIZE", ReturnTypes.ID, lSizeID, ReturnTypes.CODE, False, False))
+            sbSQL.Replace("<<SIZE_DESCRIPTION>>", clsParamVar.GetValue(typConnection, "PRODUCT_SIZE", ReturnTypes.ID, lSizeID, ReturnTypes.DESCRIPTION, False, False))
             strReturnValue = sbSQL.ToString
         Catch excError As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, excError, vbCritical)

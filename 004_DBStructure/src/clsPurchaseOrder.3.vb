@@ -155,7 +155,7 @@ Partial Public Class clsPurchaseOrder
 
             clsPurchaseOrderLine.PopulatePurchaseOrderLines(tcvSOF, typConnection, False)
 
-            If tcvSOF.StatusID <> clsPurchaseOrderStatusVar.GetValue(ePurchaseOrderStatus.CONFIRMED, typConnection, ReturnTypes.Code) Then
+            If tcvSOF.StatusID <> clsPurchaseOrderStatusVar.GetValue(ePurchaseOrderStatus.CONFIRMED, typConnection, ReturnTypes.CODE) Then
                 typConnection.chlHandler.MLMsg_Handler("clsPurchaseOrder_1", MsgBoxStyle.Exclamation) 'Order can no longer be confirmed!
                 ConfirmForecast = False
                 Exit Function
@@ -166,7 +166,7 @@ Partial Public Class clsPurchaseOrder
                 ' Resolved once per process and kept in shared fields. Every later call reuses
                 ' these values, whichever connection it comes in on.
                 _lLockTypeID = Val(typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", SearchParam_Types.Code_EqualTo, CStr(clsRecordLockTypeVar.eRecordLockType.PURCHASE_ORDER), SearchParam_SortByTypes.Code))
-                _sLockTypeDesc = typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", SearchParam_Types.ID, _lLockTypeID, SearchParam_SortByTypes.Description)
+                _sLockTypeDesc = typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", SearchParam_Types.ID, _lLockTypeID, SearchParam_SortByTypes.DESCRIPTION)
             End If
             ' A True result means the order is held by another user, whose name is returned in
             ' sLockUserName.
@@ -182,7 +182,7 @@ Partial Public Class clsPurchaseOrder
             End If
 
             'Get the default ID assuming we are not using the approval method
-            lNewStatusID = Val(clsPurchaseOrderStatusVar.GetValue(ePurchaseOrderStatus.FORECAST, typConnection, ReturnTypes.Code))
+            lNewStatusID = Val(clsPurchaseOrderStatusVar.GetValue(ePurchaseOrderStatus.FORECAST, typConnection, ReturnTypes.CODE))
 
             ' The order is pre-authorised only when its total is above zero and within the user's
             ' limit, or the total is zero and the user may approve zero orders. For example, with
@@ -193,7 +193,7 @@ Partial Public Class clsPurchaseOrder
                 Dim objUser As cls_User = clsUser.GetUser(typConnection.chlHandler.UserID, typConnection)
 
                 'Get the RecordID of the authorisation settings for the user in the parameter table.
-                Dim tcvPO As cls_Param = typConnection.prmParameters.GetParamClass("PURCHASE_ORDER_AUTH_LEVEL", SearchParam_SortByTypes.Code, objUser.AuthorisationLevelID)
+                Dim tcvPO As cls_Param = typConnection.prmParameters.GetParamClass("PURCHASE_ORDER_AUTH_LEVEL", SearchParam_SortByTypes.CODE, objUser.AuthorisationLevelID)
 
                 'Get the max amount the user can authorise (stored in the NumField1 (user-defined))
                 Dim dAuthAmount As Decimal = tcvPO.NumField1
@@ -203,7 +203,7 @@ Partial Public Class clsPurchaseOrder
 
                 If (tcvSOF.TotalAmount > 0 And tcvSOF.TotalAmount <= CType(dAuthAmount, Double)) Or (tcvSOF.TotalAmount = 0 And bAuthZeros) Then
                     'this user can change authorise the purchase
-                    lNewStatusID = Val(clsPurchaseOrderStatusVar.GetValue(ePurchaseOrderStatus.PRE_AUTHORISED, typConnection, ReturnTypes.Code))
+                    lNewStatusID = Val(clsPurchaseOrderStatusVar.GetValue(ePurchaseOrderStatus.PRE_AUTHORISED, typConnection, ReturnTypes.CODE))
                 End If
             End If
 

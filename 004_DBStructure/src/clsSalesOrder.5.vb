@@ -107,7 +107,7 @@ Partial Public Class clsSalesOrder
     Public Shared Sub UnlockSalesOrder(ByVal lSalesOrderID As Long, ByVal typConnection As IConnectionVars)
         Try
             If _lLockTypeID = 0 Then
-                _lLockTypeID = typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", LANTAVIA.Enums.SearchParam_Types.XML, 91, LANTAVIA.Enums.SearchParam_SortByTypes.NumField1)
+                _lLockTypeID = typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", LANTAVIA.Enums.SearchParam_Types.XML, 91, LANTAVIA.Enums.SearchParam_SortByTypes.Numfield1)
             End If
 
             clsRecordLock.UnLockRecord(_lLockTypeID, lSalesOrderID, typConnection)
@@ -213,7 +213,7 @@ Partial Public Class clsSalesOrder
             Dim lLockTypeID As Long
             Dim strExecuteby As String = ""
             ' Unlike the shared cache, the lock type is looked up on every call here.
-            lLockTypeID = typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", LANTAVIA.Enums.SearchParam_Types.XML, 91, LANTAVIA.Enums.SearchParam_SortByTypes.NumField1)
+            lLockTypeID = typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", LANTAVIA.Enums.SearchParam_Types.XML, 91, LANTAVIA.Enums.SearchParam_SortByTypes.Numfield1)
             For Each lID In dicSalesOrders.Keys
                 ' Any result other than FALSE_, including an error, counts as locked.
                 If clsRecordLock.CheckLock(lLockTypeID, lID, False, typConnection, strExecuteby, "", 0) <> LANTAVIA.Enums.TrueFalseErrorType.FALSE_ Then
@@ -299,7 +299,7 @@ Partial Public Class clsSalesOrder
 
             'get the locktypeid for SalesOrder
             If _lLockTypeID = 0 Then
-                _lLockTypeID = CLng(Val(typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", LANTAVIA.Enums.SearchParam_Types.XML, 91, LANTAVIA.Enums.SearchParam_SortByTypes.NumField1).ToString))
+                _lLockTypeID = CLng(Val(typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", LANTAVIA.Enums.SearchParam_Types.XML, 91, LANTAVIA.Enums.SearchParam_SortByTypes.Numfield1).ToString))
             End If
             ' The caller's cache is cleared so it holds only orders updated in this call.
             dicSalesOrderCache.Clear()
@@ -313,7 +313,7 @@ Partial Public Class clsSalesOrder
                 'check status, and update if picked or dispatched
                 Select Case clsParamVar.GetEnum(typConnection, "SALES_ORDER_PHYSICAL_STATUS",
                                                 typSalesOrder.OperationalStatusID,
-                                                LANTAVIA.Enums.ReturnTypes.NumField1, False)
+                                                LANTAVIA.Enums.ReturnTypes.Numfield1, False)
                     ' Only picked or dispatched orders are updated. Every other status is reported
                     ' and excluded.
                     Case eSalesOrdPhysicalStatus.Picked, eSalesOrdPhysicalStatus.Despatched
@@ -455,7 +455,7 @@ Partial Public Class clsSalesOrder
                             ' The delivery method comes only from the customer's comms details for
                             ' the e-mail export mailing type.
                             Dim typDebtorCommsDetail As LANTAVIA.Entities.cls_DebtorCommsDetails = clsDebtorCommsDetails.GetDebtorCommsDetailsForInvoice(" Where DebtorID = " & typSalesOrder.CustomerID & " and ExportMailingtypeID = " & lExportMailingTypeEmail, typConnection)
-                            Dim lDeliveryMethodID As Integer = clsParamVar.GetEnum(typConnection, "INVOICE_METHOD", typDebtorCommsDetail.DeliveryMethodID, LANTAVIA.Enums.ReturnTypes.NumField1, False)
+                            Dim lDeliveryMethodID As Integer = clsParamVar.GetEnum(typConnection, "INVOICE_METHOD", typDebtorCommsDetail.DeliveryMethodID, LANTAVIA.Enums.ReturnTypes.Numfield1, False)
                             Select Case lDeliveryMethodID
                                 Case eInvoiceMethod.Print
                                     'if statements, print order but don't email

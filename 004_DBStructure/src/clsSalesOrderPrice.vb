@@ -178,7 +178,7 @@ Public Class clsSalesOrderPrice
   Private Shared Function GetPricingDLLFullPathName(ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars) As String
     Dim strRetVal As String = ""
     Try
-      Dim typPricing_In_Use As cls_Param = typConnection.prmParameters.GetParamClass("PRICING_IN_USE", SearchParam_SortByTypes.ID, "DEFAULT")
+      Dim typPricing_In_Use As cls_Param = typConnection.prmParameters.GetParamClass("PRICING_IN_USE", SearchParam_SortByTypes.id, "DEFAULT")
 
       If typPricing_In_Use.ID > 0 Then
         Dim typParamMultiLink As cls_Param = typConnection.prmParameters.GetParamClass("PRICING_MODULES", CLng(typPricing_In_Use.NumField1))

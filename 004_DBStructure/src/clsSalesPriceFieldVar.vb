@@ -43,7 +43,7 @@ Public Class clsSalesPriceFieldVar
 	''' or business logic processing.
 	''' </remarks>
 	Public Overloads Shared Function GetValue(ByVal eStatus As eSalesPriceField, ByVal typConnection As IConnectionVars, _
-					Optional ByVal eField As ReturnTypes = ReturnTypes.Description) As String
+					Optional ByVal eField As ReturnTypes = ReturnTypes.DESCRIPTION) As String
 
 		' An empty string is returned when no row matches or an error is handled.
 		Dim strReturnValue As String = ""

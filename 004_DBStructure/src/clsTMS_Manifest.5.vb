@@ -559,8 +559,8 @@ Partial Public Class clsTMS_Manifest
   Public Shared Sub PopulateStatus(ByVal typManifest As cls_TMS_Manifest, ByVal typConnection As IConnectionVars)
 
     Try
-      typManifest._StatusCode = clsParamVar.GetValue(typConnection, "MANIFEST_STATUS", ReturnTypes.ID, typManifest.StatusID, ReturnTypes.Code, False, False)
-      typManifest._StatusDescription = clsParamVar.GetValue(typConnection, "MANIFEST_STATUS", ReturnTypes.ID, typManifest.StatusID, ReturnTypes.Description, False, False)
+      typManifest._StatusCode = clsParamVar.GetValue(typConnection, "MANIFEST_STATUS", ReturnTypes.id, typManifest.StatusID, ReturnTypes.code, False, False)
+      typManifest._StatusDescription = clsParamVar.GetValue(typConnection, "MANIFEST_STATUS", ReturnTypes.id, typManifest.StatusID, ReturnTypes.description, False, False)
       ' Val turns non-numeric or empty text into 0, so an unknown status gives a numeric value of
       ' 0 instead of an error.
       typManifest._StatusNumeric = Val(clsParamVar.GetValue(typConnection, "MANIFEST_STATUS", ReturnTypes.ID, typManifest.StatusID, ReturnTypes.NumField1, False, False).ToString)

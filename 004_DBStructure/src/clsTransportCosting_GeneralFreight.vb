@@ -179,7 +179,7 @@ Public Class clsTransportCosting_GeneralFreight
                     ' These IDs are set again for each consignment because the same pricing
                     ' variables object is reused across the whole loop.
                     typPricingVariables_PieceRate.SetPricingTableID(enumPricingTableType.TransportContractor, typCurrConsignemnt.SubcontractorID)
-                    typPricingVariables_PieceRate.SetPricingTableID(enumPricingTableType.SubContractorZone, typCurrConsignemnt._SubcontractorZoneID)
+                    typPricingVariables_PieceRate.SetPricingTableID(enumPricingTableType.SubcontractorZone, typCurrConsignemnt._SubcontractorZoneID)
                     typPricingVariables_PieceRate.SetPricingTableID(enumPricingTableType.Debtor, typCurrConsignemnt.DebtorID)
                     typPricingVariables_PieceRate.SetPricingTableID(enumPricingTableType.TransportMode, typCurrConsignemnt.TransportModeID)
                     typPricingVariables_PieceRate.SetPricingTableID(enumPricingTableType.ConsignmentZone, typCurrConsignemnt._FromDeliveryZoneID)
@@ -222,7 +222,7 @@ Public Class clsTransportCosting_GeneralFreight
                     ' Add on fixed rate costs for whole consigment 
                     If bCalcChargeableCommodityDetail Then
                         typPricingVariables_General.SetPricingTableID(enumPricingTableType.TransportContractor, typCurrConsignemnt.SubcontractorID)
-                        typPricingVariables_General.SetPricingTableID(enumPricingTableType.SubContractorZone, typCurrConsignemnt._SubcontractorZoneID)
+                        typPricingVariables_General.SetPricingTableID(enumPricingTableType.SubcontractorZone, typCurrConsignemnt._SubcontractorZoneID)
                         typPricingVariables_General.SetPricingTableID(enumPricingTableType.Debtor, typCurrConsignemnt.DebtorID)
                         typPricingVariables_General.SetPricingTableID(enumPricingTableType.TransportMode, typCurrConsignemnt.TransportModeID)
                         typPricingVariables_General.AssignToPricingSearch(typSearchMinimumRate, eManifestDate)
@@ -318,7 +318,7 @@ Public Class clsTransportCosting_GeneralFreight
                         ' quantity is forced to 1 after AssignToPricingSearch.
                         typSearchMinimumCharge = typPricingVariables_MinimumCost.AssignValuesToPricingCode(typCurrConsignemnt)
                         typPricingVariables_MinimumCost.SetPricingTableID(enumPricingTableType.TransportContractor, typCurrConsignemnt.SubcontractorID)
-                        typPricingVariables_MinimumCost.SetPricingTableID(enumPricingTableType.SubContractorZone, typCurrConsignemnt._SubcontractorZoneID)
+                        typPricingVariables_MinimumCost.SetPricingTableID(enumPricingTableType.SubcontractorZone, typCurrConsignemnt._SubcontractorZoneID)
                         typPricingVariables_MinimumCost.SetPricingTableID(enumPricingTableType.Debtor, typCurrConsignemnt.DebtorID)
                         typPricingVariables_MinimumCost.SetPricingTableID(enumPricingTableType.TransportMode, typCurrConsignemnt.TransportModeID)
                         typPricingVariables_MinimumCost.AssignToPricingSearch(typSearchMinimumCharge, typCurrConsignemnt.DeliveryDate)
@@ -442,7 +442,7 @@ Public Class clsTransportCosting_GeneralFreight
                                                                                                      False)
                     End If
                     typPricingVariables_Contractor.SetPricingTableID(enumPricingTableType.TransportContractor, typCurrConsignemnt.SubcontractorID)
-                    typPricingVariables_Contractor.SetPricingTableID(enumPricingTableType.SubContractorZone, typCurrConsignemnt._SubcontractorZoneID)
+                    typPricingVariables_Contractor.SetPricingTableID(enumPricingTableType.SubcontractorZone, typCurrConsignemnt._SubcontractorZoneID)
                     typPricingVariables_Contractor.SetPricingTableID(enumPricingTableType.Debtor, typCurrConsignemnt.DebtorID)
                     typPricingVariables_Contractor.SetPricingTableID(enumPricingTableType.TransportMode, typCurrConsignemnt.TransportModeID)
 
@@ -482,7 +482,7 @@ Public Class clsTransportCosting_GeneralFreight
                     ' used as a floor.
                     If bCalcByUnit Then
                         typPricingVariables_Minimum.SetPricingTableID(enumPricingTableType.TransportContractor, typCurrConsignemnt.SubcontractorID)
-                        typPricingVariables_Minimum.SetPricingTableID(enumPricingTableType.SubContractorZone, typCurrConsignemnt._SubcontractorZoneID)
+                        typPricingVariables_Minimum.SetPricingTableID(enumPricingTableType.SubcontractorZone, typCurrConsignemnt._SubcontractorZoneID)
                         typPricingVariables_Minimum.SetPricingTableID(enumPricingTableType.Debtor, typCurrConsignemnt.DebtorID)
                         typPricingVariables_Minimum.SetPricingTableID(enumPricingTableType.TransportMode, typCurrConsignemnt.TransportModeID)
                         typPricingVariables_Minimum.AssignToPricingSearch(typSearchMinimumRate, eManifestDate)
@@ -734,7 +734,7 @@ Public Class clsTransportCosting_GeneralFreight
             Dim typSubcontractorZone As cls_TMS_SubcontractorZone = clsSalesOrder.GetSubcontractorZone(typSalesOrder, _typConnection)
             ' If GetSubcontractorZone returns Nothing, reading ID throws and the method returns
             ' -1.
-            typPricingVariables_Contractor.SetPricingTableID(enumPricingTableType.SubContractorZone, typSubcontractorZone.ID)
+            typPricingVariables_Contractor.SetPricingTableID(enumPricingTableType.SubcontractorZone, typSubcontractorZone.ID)
             typPricingVariables_Contractor.SetPricingTableID(enumPricingTableType.Debtor, typSalesOrder.CustomerID)
 
             typSearchSubcontractorCost.SearchQuantity = CDbl(typSalesOrder.GetTotalWeight())

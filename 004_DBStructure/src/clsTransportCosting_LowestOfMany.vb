@@ -459,7 +459,7 @@ Public Class clsTransportCosting_LowestOfMany
             pvPricingCodeVariables.SetPricingTableSearchSetting(LANTAVIA.Enums.EnumSearchSettings.MustExist)
 
             pvPricingCodeVariables.SetPricingTableSearchSetting(LANTAVIA.Enums.enumPricingTableType.TransportContractor, LANTAVIA.Enums.EnumSearchSettings.CannotExist)
-            pvPricingCodeVariables.SetPricingTableSearchSetting(LANTAVIA.Enums.enumPricingTableType.SubContractorZone, LANTAVIA.Enums.EnumSearchSettings.CannotExist)
+            pvPricingCodeVariables.SetPricingTableSearchSetting(LANTAVIA.Enums.enumPricingTableType.SubcontractorZone, LANTAVIA.Enums.EnumSearchSettings.CannotExist)
             pvPricingCodeVariables.SetPricingTableSearchSetting(LANTAVIA.Enums.enumPricingTableType.CollectionMethod, LANTAVIA.Enums.EnumSearchSettings.CannotExist)
             strConditions = clsPricingEffectiveDate.GetPricingEffectiveDateConditions(_typConnection, typPricingSearchall, pvPricingCodeVariables.TableSearchSettings)
 

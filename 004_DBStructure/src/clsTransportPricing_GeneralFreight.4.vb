@@ -95,7 +95,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                         For Each typAddPricingCode In glColPricingCodes
                             typSearch = typAddPricingCode.AssignValuesToPricingCode(typConsignment, i)
                             typAddPricingCode.SetPricingTableID(LANTAVIA.Enums.enumPricingTableType.COMMODITY_CODE, typCollectiveCommodity.ChargeableCommodityID)
-                            typAddPricingCode.AssignToPricingSearch(typSearch, LANTAVIA.Enums.enumPricingTableType.None)
+                            typAddPricingCode.AssignToPricingSearch(typSearch, LANTAVIA.Enums.enumPricingTableType.NONE)
                             typTempSearch = CType(typSearch.Clone, LANTAVIA.Entities.cls_PricingSearch)
                             ' If the lookup fails for the line's own code, the line gets an empty
                             ' charge detail. If it fails for an add-on, that add-on is skipped.
