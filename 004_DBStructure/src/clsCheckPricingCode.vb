@@ -121,7 +121,7 @@ Public Class clsCheckPricingCode : Implements IDisposable
 
     Private Function LoadPricingCodeDetails()
         Try
-            _typPricingCodeParam = _typConnection.prmParameters.GetParamClass("PRICING_CODE", SearchParam_SortByTypes.ID, _lPricingCodeID.ToString)
+            _typPricingCodeParam = _typConnection.prmParameters.GetParamClass("PRICING_CODE", SearchParam_SortByTypes.ByID, _lPricingCodeID.ToString)
             ' An ID of 0 or less means no PRICING_CODE row was found. Exit Try skips the qty-break
             ' line below, so the flag keeps its previous value and the function still returns
             ' True. Callers should read CriticalErrorsFound, not the return value.

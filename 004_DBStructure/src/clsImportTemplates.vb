@@ -523,7 +523,7 @@ GP_EXIT:
             Dim sSQL As String = ""
             ' An existing mapping is matched by Code equal to the incoming value within this
             ' parameter.
-            Dim lExistingID As Long = Val(_typConnection.prmParameters.GetParamID(ToParamName, SearchParam_Types.Code_EqualTo, IncomingValue))
+            Dim lExistingID As Long = Val(_typConnection.prmParameters.GetParamID(ToParamName, SearchParam_Types.Code, IncomingValue))
             If lExistingID > 0 Then
                 ' An update changes only the target ID and audit columns. With bUpdateIfExists
                 ' False, the row is left alone and False is returned.

@@ -579,9 +579,9 @@ ErrHandler:
         Try
             ' The Posted, Correcting and CorrectingPosted statuses are looked up by the codes 3, 6
             ' and 7. Success requires all three IDs to be positive.
-            _lStatusID_Posted = typConnection.prmParameters.GetParamID("JOURNAL_REVIEW_PROCESS_STATUS", SearchParam_Types.Code_EqualTo, CStr(3), SearchParam_SortByTypes.Sort_Order)
-            _lStatusID_Correcting = typConnection.prmParameters.GetParamID("JOURNAL_REVIEW_PROCESS_STATUS", SearchParam_Types.Code_EqualTo, CStr(6), SearchParam_SortByTypes.Sort_Order)
-            _lStatusID_CorrectingPosted = typConnection.prmParameters.GetParamID("JOURNAL_REVIEW_PROCESS_STATUS", SearchParam_Types.Code_EqualTo, CStr(7), SearchParam_SortByTypes.Sort_Order)
+            _lStatusID_Posted = typConnection.prmParameters.GetParamID("JOURNAL_REVIEW_PROCESS_STATUS", SearchParam_Types.CODE, CStr(3), SearchParam_SortByTypes.Sort_Order)
+            _lStatusID_Correcting = typConnection.prmParameters.GetParamID("JOURNAL_REVIEW_PROCESS_STATUS", SearchParam_Types.CODE, CStr(6), SearchParam_SortByTypes.Sort_Order)
+            _lStatusID_CorrectingPosted = typConnection.prmParameters.GetParamID("JOURNAL_REVIEW_PROCESS_STATUS", SearchParam_Types.CODE, CStr(7), SearchParam_SortByTypes.Sort_Order)
             If _lStatusID_Posted > 0 And _lStatusID_Correcting > 0 And _lStatusID_CorrectingPosted > 0 Then
                 bResult = True
             End If

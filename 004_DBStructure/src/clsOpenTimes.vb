@@ -526,7 +526,7 @@ Public Class clsOpenTimes
                         If sColValue.Length > 3 Then
                             sColValue = Microsoft.VisualBasic.Left(sColValue, 3)
                         End If
-                        If _typConnection.prmParameters.SearchParamID("DAYOFWEEK", SearchParam_Types.Code_EqualTo, sColValue, lParamID, Nothing) = RecordsFound.True Then
+                        If _typConnection.prmParameters.SearchParamID("DAYOFWEEK", SearchParam_Types.Code, sColValue, lParamID, Nothing) = RecordsFound.True Then
                             typDayOfWeek = _typConnection.prmParameters.GetParamClass("DAYOFWEEK", lParamID)
                             _grdXtraGrid.Item(iRow, _iColStartDayID) = lParamID
                             _grdXtraGrid.Item(iRow, iCol) = typDayOfWeek.Code

@@ -603,8 +603,8 @@ Partial Public Class clsPackageNumber
             Dim typPrincipalUOM As New cls_ProdAltUOM
             ' The pallet unit is found through the UOM_TYPE parameter with code 1. If it is not
             ' found, no conversion is loaded and the one-pallet rule applies.
-            Dim lUOMTypeID As Long = CLng(typConnection.prmParameters.GetParamID("UOM_TYPE", SearchParam_Types.Code_EqualTo, 1))
-            Dim lUOMID_Pallet As Long = CLng(typConnection.prmParameters.GetParamID("UNIT_OF_MEASURE", SearchParam_Types.Code_EqualTo, lUOMTypeID))
+            Dim lUOMTypeID As Long = CLng(typConnection.prmParameters.GetParamID("UOM_TYPE", SearchParam_Types.Code, 1))
+            Dim lUOMID_Pallet As Long = CLng(typConnection.prmParameters.GetParamID("UNIT_OF_MEASURE", SearchParam_Types.Code, lUOMTypeID))
 
             If lUOMID_Pallet > 0 Then
                 typPrincipalUOM = clsProdAltUOM.GetProdAltUOM(typConnection, lPrincipalID, lProductID, lUOMID_Pallet)

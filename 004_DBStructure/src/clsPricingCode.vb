@@ -76,7 +76,7 @@ Public Class clsPricingCode
 		Try
 			' Matches by code name, sorted by NumField1. Any failure is reported and 0 is
 			' returned.
-			lReturn = CLng(typConnection.prmParameters.GetParamID("PRICING_CODE", SearchParam_Types.Code_EqualTo, sPricingCode, SearchParam_SortByTypes.NumField1))
+			lReturn = CLng(typConnection.prmParameters.GetParamID("PRICING_CODE", SearchParam_Types.Code, sPricingCode, SearchParam_SortByTypes.NumField1))
 		Catch ex As Exception
 			typConnection.chlHandler.Err_Handler(msthis, ex, MsgBoxStyle.Critical)
 		End Try

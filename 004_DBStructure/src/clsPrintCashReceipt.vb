@@ -255,8 +255,8 @@ Public Class clsPrintCashReceipt : Implements IDisposable
                 ' language has changed. Otherwise templates are reloaded only if they were edited
                 ' after the last load.
                 _hstPrintFormats = LoadFormats("CASH_RECEIPT_PRINT_FORMAT", _dteLastUpdated, _lCurrentLanguageID)
-                _sReprint = _typConnection.prmParameters.GetParamID("TRANSLATIONS", SearchParam_Types.Code_EqualTo, "Reprint", SearchParam_SortByTypes.Code)
-                _sChequeNo = _typConnection.prmParameters.GetParamID("TRANSLATIONS", SearchParam_Types.Code_EqualTo, "Cheque No", SearchParam_SortByTypes.Code)
+                _sReprint = _typConnection.prmParameters.GetParamID("TRANSLATIONS", SearchParam_Types.CODE, "Reprint", SearchParam_SortByTypes.CODE)
+                _sChequeNo = _typConnection.prmParameters.GetParamID("TRANSLATIONS", SearchParam_Types.CODE, "Cheque No", SearchParam_SortByTypes.CODE)
             ElseIf clsCommonFunctions.IsUpdatedSince(_dteLastUpdated, "CASH_RECEIPT_PRINT_FORMAT", typConnection) Then
                 _hstPrintFormats = LoadFormats("CASH_RECEIPT_PRINT_FORMAT", _dteLastUpdated, _lCurrentLanguageID)
             End If

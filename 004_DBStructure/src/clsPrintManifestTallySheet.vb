@@ -200,7 +200,7 @@ Public Class clsPrintManifestTallySheet
 
             _lManifestID = lManifestID
 
-            _sContinued = typConnection.prmParameters.GetParamID("TRANSLATIONS", SearchParam_Types.Code_EqualTo, "(Cont.)", SearchParam_SortByTypes.Code)
+            _sContinued = typConnection.prmParameters.GetParamID("TRANSLATIONS", SearchParam_Types.Code, "(Cont.)", SearchParam_SortByTypes.Code)
 
             'Check to see if the formats have been loaded, if not then load them and do not check for updates
             If _hstFormats Is Nothing Or _lLastLanguageID <> sysInfo.CurrentLanguageID Then

@@ -166,11 +166,11 @@ Public Class clsPrintPurchaseOrder
             ' instance and batch.
             If _typDefaultValueVar Is Nothing Then _typDefaultValueVar = New clsDefaultValueVar(typConnection, "PURCHASE_ORDER")
             If _typDefaultValueVar.GetValue_DefaultValue("PURCH_WATERMARK_REPAIR") = clsYesNoVar.Yes(typConnection) Then
-                sRepairOrderWatermark = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.Code_EqualTo, "RepairOrder", LANTAVIA.Enums.SearchParam_SortByTypes.Description)
+                sRepairOrderWatermark = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.Code, "RepairOrder", LANTAVIA.Enums.SearchParam_SortByTypes.Description)
             End If
 
             If _typDefaultValueVar.GetValue_DefaultValue("BACKORDER_WATERMARK") = clsYesNoVar.Yes(typConnection) Then
-                sBackOrderWatermark = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.Code_EqualTo, "Backorder", LANTAVIA.Enums.SearchParam_SortByTypes.Description)
+                sBackOrderWatermark = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.Code, "Backorder", LANTAVIA.Enums.SearchParam_SortByTypes.Description)
             End If
 
             ' If the dialog is cancelled nothing is printed and the progress controls stay hidden.
@@ -318,11 +318,11 @@ Public Class clsPrintPurchaseOrder
             sWatermark = ""
             If _typDefaultValueVar Is Nothing Then _typDefaultValueVar = New clsDefaultValueVar(typConnection, "PURCHASE_ORDER")
             If _typDefaultValueVar.GetValue_DefaultValue("PURCH_WATERMARK_REPAIR") = clsYesNoVar.Yes(typConnection) Then
-                sRepairOrderWatermark = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.Code_EqualTo, "RepairOrder", LANTAVIA.Enums.SearchParam_SortByTypes.Description)
+                sRepairOrderWatermark = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.Code, "RepairOrder", LANTAVIA.Enums.SearchParam_SortByTypes.Description)
             End If
 
             If _typDefaultValueVar.GetValue_DefaultValue("BACKORDER_WATERMARK") = clsYesNoVar.Yes(typConnection) Then
-                sBackOrderWatermark = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.Code_EqualTo, "Backorder", LANTAVIA.Enums.SearchParam_SortByTypes.Description)
+                sBackOrderWatermark = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.Code, "Backorder", LANTAVIA.Enums.SearchParam_SortByTypes.Description)
             End If
 
             If tpvPrintView.ShowPrintDialog(prcPrinter) = Windows.Forms.DialogResult.OK Then
@@ -460,15 +460,15 @@ Public Class clsPrintPurchaseOrder
 
             If _typDefaultValueVar Is Nothing Then _typDefaultValueVar = New clsDefaultValueVar(typConnection, "PURCHASE_ORDER")
             If _typDefaultValueVar.GetValue_DefaultValue("PURCH_WATERMARK_REPAIR") = clsYesNoVar.Yes(typConnection) Then
-                _sRepairOrderWatermark = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.Code_EqualTo, "RepairOrder", LANTAVIA.Enums.SearchParam_SortByTypes.Description)
+                _sRepairOrderWatermark = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.Code, "RepairOrder", LANTAVIA.Enums.SearchParam_SortByTypes.Description)
             End If
 
             If _typDefaultValueVar.GetValue_DefaultValue("PURCH_WATERMARK_SPECIAL") = clsYesNoVar.Yes(typConnection) Then
-                _sSpecialOrderWatermark = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.Code_EqualTo, "SpecialOrder", LANTAVIA.Enums.SearchParam_SortByTypes.Description)
+                _sSpecialOrderWatermark = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.Code, "SpecialOrder", LANTAVIA.Enums.SearchParam_SortByTypes.Description)
             End If
 
             If _typDefaultValueVar.GetValue_DefaultValue("BACKORDER_WATERMARK") = clsYesNoVar.Yes(typConnection) Then
-                _sBackOrderWatermark = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.Code_EqualTo, "Backorder", LANTAVIA.Enums.SearchParam_SortByTypes.Description)
+                _sBackOrderWatermark = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.Code, "Backorder", LANTAVIA.Enums.SearchParam_SortByTypes.Description)
             End If
 
             _lDefaultCurrencyID = Val(_typDefaultValueVar.GetValue("PURCH_DEFAULT_CURRENCY", LANTAVIA.Enums.EnumReturnValue.Value))
@@ -489,12 +489,12 @@ Public Class clsPrintPurchaseOrder
             ' only if their parameters changed after the cached timestamp.
             If Not _dicFormats.ContainsKey(sFormatName) Or typConnection.chlHandler.Language.CurrentLanguageID <> _lLastLanguageID Then
                 LoadFormats(sFormatName, typConnection)
-                _sTelephoneNo = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.Code_EqualTo, "Telephone", LANTAVIA.Enums.SearchParam_SortByTypes.Description)
-                _sFaxNumber = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.Code_EqualTo, "Fax", LANTAVIA.Enums.SearchParam_SortByTypes.Description)
-                _sRePrinted = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.Code_EqualTo, "Reprint", LANTAVIA.Enums.SearchParam_SortByTypes.Description)
-                _sContinued = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.Code_EqualTo, "(Cont.)", LANTAVIA.Enums.SearchParam_SortByTypes.Description)
-                _sHeadOffice = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.Code_EqualTo, "Head Office", LANTAVIA.Enums.SearchParam_SortByTypes.Description)
-                _sBranch = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.Code_EqualTo, "Branch", LANTAVIA.Enums.SearchParam_SortByTypes.Description)
+                _sTelephoneNo = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.Code, "Telephone", LANTAVIA.Enums.SearchParam_SortByTypes.Description)
+                _sFaxNumber = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.Code, "Fax", LANTAVIA.Enums.SearchParam_SortByTypes.Description)
+                _sRePrinted = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.Code, "Reprint", LANTAVIA.Enums.SearchParam_SortByTypes.Description)
+                _sContinued = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.Code, "(Cont.)", LANTAVIA.Enums.SearchParam_SortByTypes.Description)
+                _sHeadOffice = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.Code, "Head Office", LANTAVIA.Enums.SearchParam_SortByTypes.Description)
+                _sBranch = typConnection.prmParameters.GetParamID("TRANSLATIONS", LANTAVIA.Enums.SearchParam_Types.Code, "Branch", LANTAVIA.Enums.SearchParam_SortByTypes.Description)
 
                 ' Excise product type IDs are shared and refreshed only on this first-load or
                 ' language-change path.

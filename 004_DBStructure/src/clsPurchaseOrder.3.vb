@@ -132,7 +132,7 @@ Partial Public Class clsPurchaseOrder
         Try
 
             'Customer Specifics
-            Call clsRecordLock.UnLockRecord(typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", SearchParam_Types.Code_EqualTo, CStr(clsRecordLockTypeVar.eRecordLockType.PURCHASE_ORDER), SearchParam_SortByTypes.Code), lPurchaseOrderID, typConnection)
+            Call clsRecordLock.UnLockRecord(typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", SearchParam_Types.CODE, CStr(clsRecordLockTypeVar.eRecordLockType.PURCHASE_ORDER), SearchParam_SortByTypes.CODE), lPurchaseOrderID, typConnection)
 
         Catch ex As Exception
             Call typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
@@ -165,7 +165,7 @@ Partial Public Class clsPurchaseOrder
             If _lLockTypeID = 0 Then
                 ' Resolved once per process and kept in shared fields. Every later call reuses
                 ' these values, whichever connection it comes in on.
-                _lLockTypeID = Val(typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", SearchParam_Types.Code_EqualTo, CStr(clsRecordLockTypeVar.eRecordLockType.PURCHASE_ORDER), SearchParam_SortByTypes.Code))
+                _lLockTypeID = Val(typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", SearchParam_Types.CODE, CStr(clsRecordLockTypeVar.eRecordLockType.PURCHASE_ORDER), SearchParam_SortByTypes.CODE))
                 _sLockTypeDesc = typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", SearchParam_Types.ID, _lLockTypeID, SearchParam_SortByTypes.DESCRIPTION)
             End If
             ' A True result means the order is held by another user, whose name is returned in

@@ -1116,7 +1116,7 @@ Public Class clsSalesOrderAutoDespatch
                 typBatchDetail.SerialBatchID = CLng(.Item("ProdWHBatchID"))
                 typBatchDetail.GradeID = .Item("GradeID")
                 If .Item("GradeID") > 0 Then
-                    typBatchDetail._GradeCode = typConnection.prmParameters.GetParamID("PRODUCT_GRADE", SearchParam_Types.eExact, .Item("GradeID"), SearchParam_SortByTypes.Code)
+                    typBatchDetail._GradeCode = typConnection.prmParameters.GetParamID("PRODUCT_GRADE", SearchParam_Types.eExact, .Item("GradeID"), SearchParam_SortByTypes.eCODE)
 
                 End If
 

@@ -339,7 +339,7 @@ Public Class clsSendSMS_MessageMedia
                                                                    SearchParam_SortByTypes.ByTypeOther)))
 
             Dim cSMS_emailSetup As LANTAVIA.Entities.cls_Param = typConnection.prmParameters.GetParamClass("EMAIL_SETUP",
-                                                                                SearchParam_SortByTypes.ID,
+                                                                                SearchParam_SortByTypes.ByID,
                                                                                 CStr(iEmailingSetupID))
 
             sSendFromDisplay = cSMS_emailSetup.Description

@@ -29,7 +29,7 @@ Public Class clsTax
 
             Dim sTaxCode As String = GetBASTaxCode(typConnection)
 
-            lTaxID = CLng(typConnection.prmParameters.GetParamID("BAS_DEFAULT_TAX", SearchParam_Types.Code_EqualTo, sTaxCode, SearchParam_SortByTypes.ID))
+            lTaxID = CLng(typConnection.prmParameters.GetParamID("BAS_DEFAULT_TAX", SearchParam_Types.Code, sTaxCode, SearchParam_SortByTypes.ID))
 
             typParam = typConnection.prmParameters.GetParamClass("BAS_DEFAULT_TAX", lTaxID)
 

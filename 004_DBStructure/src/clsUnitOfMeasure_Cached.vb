@@ -48,7 +48,7 @@ Public Class clsUnitOfMeasure_Cached
 
         Try
             If IsNothing(_hstID_Type(eType)) Then
-                Dim lTypeID As Long = Val(typConnection.prmParameters.GetParamID("UOM_TYPE", SearchParam_Types.ParamCodeParamDesc, eType, SearchParam_SortByTypes.Code))
+                Dim lTypeID As Long = Val(typConnection.prmParameters.GetParamID("UOM_TYPE", SearchParam_Types.ParamCodeParamDesc, eType, SearchParam_SortByTypes.ParamCode))
                 ' An unresolved type returns an empty cls_Param and is not cached, so it is
                 ' looked up again next time.
                 If lTypeID < 1 Then Return typParam

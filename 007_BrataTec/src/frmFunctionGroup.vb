@@ -114,7 +114,7 @@ Public Class frmFunctionGroup
         ' Clear or Save, since all of them pass it.
         Try
             ' Sets the record lock type to the variable
-            _lLockTypeID = gtypConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", SearchParam_Types.NumField1, 230, SearchParam_SortByTypes.Description)
+            _lLockTypeID = gtypConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", SearchParam_Types.Access, 230, SearchParam_SortByTypes.Description)
 
             ' Makes SetPanelCollapsed act on the client-functions pane.
             SplitContainer1.CollapsePanel = DevExpress.XtraEditors.SplitCollapsePanel.Panel2
