@@ -76,7 +76,7 @@ Public Class clsPricingCode
 		Try
 			' Matches by code name, sorted by NumField1. Any failure is reported and 0 is
 			' returned.
-			lReturn = CLng(typConnection.prmParameters.GetParamID("PRICING_CODE", SearchParam_Types.Code_EqualTo, sPricingCode, SearchParam_SortByTypes.NumField1))
+			lReturn = CLng(typConnection.prmParameters.GetParamID("PRICING_CODE", SearchParam_Types.Code, sPricingCode, SearchParam_SortByTypes.NumField1))
 		Catch ex As Exception
 			typConnection.chlHandler.Err_Handler(msthis, ex, MsgBoxStyle.Critical)
 		End Try
@@ -227,9 +227,9 @@ Public Class clsPricingCode
 			Dim lValue As String = ""
 			Select Case eFeatureFlag
 				Case enumPricingTableFeature.AllowBlanks
-					lValue = clsParamVar.GetValue(typConnection, "PRICING_CODE_TABLE_FEATURES", strSearch, ReturnTypes.NumField3)
+					lValue = clsParamVar.GetValue(typConnection, "PRICING_CODE_TABLE_FEATURES", strSearch, ReturnTypes.Numfield3)
 				Case enumPricingTableFeature.HideInactive
-					lValue = clsParamVar.GetValue(typConnection, "PRICING_CODE_TABLE_FEATURES", strSearch, ReturnTypes.NumField4)
+					lValue = clsParamVar.GetValue(typConnection, "PRICING_CODE_TABLE_FEATURES", strSearch, ReturnTypes.Numfield4)
 			End Select
 			' Val reads only a leading number, so an empty or non-numeric value gives 0 and
 			' the flag is False. Unknown leaves lValue empty, so it is always False.
