@@ -24,18 +24,18 @@ Public Class clsAreaToArea
                 Case TrueFalseErrorType.False
                     Dim drwLink As DataRow = dtsLinks.Tables(0).Rows(0)
                     With typAreaToArea
-                        .ID = Val(ColumnValue(drwLink, "ID"))
-                        .SenderAreaID = Val(ColumnValue(drwLink, "SenderAreaID"))
-                        .ReceiverAreaID = Val(ColumnValue(drwLink, "ReceiverAreaID"))
-                        .ChargeZoneID = Val(ColumnValue(drwLink, "ChargeZoneID"))
-                        .NumberKMs = Val(ColumnValue(drwLink, "NumberKMs"))
-                        .NumberHours = Val(ColumnValue(drwLink, "NumberHours"))
-                        .ReciprocalFlag = Val(ColumnValue(drwLink, "ReciprocalFlag"))
-                        .Active = Val(ColumnValue(drwLink, "Active"))
-                        .CreatedByID = Val(ColumnValue(drwLink, "CreatedByID"))
-                        .UpdatedByID = Val(ColumnValue(drwLink, "UpdatedByID"))
-                        If ColumnValue(drwLink, "DateCreated") <> "" Then .DateCreated = CDate(drwLink("DateCreated"))
-                        If ColumnValue(drwLink, "DateUpdated") <> "" Then .DateUpdated = CDate(drwLink("DateUpdated"))
+                        .ID = Val(clsCommonFunctions.ColumnValue(drwLink, "ID"))
+                        .SenderAreaID = Val(clsCommonFunctions.ColumnValue(drwLink, "SenderAreaID"))
+                        .ReceiverAreaID = Val(clsCommonFunctions.ColumnValue(drwLink, "ReceiverAreaID"))
+                        .ChargeZoneID = Val(clsCommonFunctions.ColumnValue(drwLink, "ChargeZoneID"))
+                        .NumberKMs = Val(clsCommonFunctions.ColumnValue(drwLink, "NumberKMs"))
+                        .NumberHours = Val(clsCommonFunctions.ColumnValue(drwLink, "NumberHours"))
+                        .ReciprocalFlag = Val(clsCommonFunctions.ColumnValue(drwLink, "ReciprocalFlag"))
+                        .Active = Val(clsCommonFunctions.ColumnValue(drwLink, "Active"))
+                        .CreatedByID = Val(clsCommonFunctions.ColumnValue(drwLink, "CreatedByID"))
+                        .UpdatedByID = Val(clsCommonFunctions.ColumnValue(drwLink, "UpdatedByID"))
+                        If clsCommonFunctions.ColumnValue(drwLink, "DateCreated") <> "" Then .DateCreated = CDate(drwLink("DateCreated"))
+                        If clsCommonFunctions.ColumnValue(drwLink, "DateUpdated") <> "" Then .DateUpdated = CDate(drwLink("DateUpdated"))
                     End With
             End Select
         Catch ex As Exception
@@ -44,9 +44,5 @@ Public Class clsAreaToArea
         Return typAreaToArea
     End Function
 
-    Private Shared Function ColumnValue(ByVal drwRow As DataRow, ByVal sColumn As String) As String
-        If Not drwRow.Table.Columns.Contains(sColumn) OrElse IsDBNull(drwRow(sColumn)) Then Return ""
-        Return drwRow(sColumn).ToString
-    End Function
 
 End Class

@@ -36,28 +36,28 @@ Public Class clsCNItemLine
     Public Shared Function Populate_TMS_CNItemLine(ByVal drwLine As DataRow) As cls_TMS_CNItemLine
         Dim typLine As New cls_TMS_CNItemLine
         With typLine
-            .ID = Val(ColumnValue(drwLine, "ID"))
-            .ConsignmentLineID = Val(ColumnValue(drwLine, "ConsignmentLineID"))
-            .ConsignmentID = Val(ColumnValue(drwLine, "ConsignmentID"))
-            .ItemNo = Val(ColumnValue(drwLine, "ItemNo"))
-            .Items = Val(ColumnValue(drwLine, "Items"))
-            .Pallets = Val(ColumnValue(drwLine, "Pallets"))
-            .PalletSpaces = Val(ColumnValue(drwLine, "PalletSpaces"))
-            .Weight = Val(ColumnValue(drwLine, "Weight"))
-            .Cubic = Val(ColumnValue(drwLine, "Cubic"))
-            .Width = Val(ColumnValue(drwLine, "Width"))
-            .Length = Val(ColumnValue(drwLine, "Length"))
-            .Height = Val(ColumnValue(drwLine, "Height"))
-            .DGWeightValue = Val(ColumnValue(drwLine, "DGWeightValue"))
-            .Barcode = ColumnValue(drwLine, "Barcode")
-            .Barcode2D = ColumnValue(drwLine, "Barcode2D")
-            .ArticleNumber = ColumnValue(drwLine, "ArticleNumber")
-            .SerialBatch = ColumnValue(drwLine, "SerialBatch")
-            If ColumnValue(drwLine, "LastScanDate") <> "" Then .LastScanDate = CDate(drwLine("LastScanDate"))
-            .PODID = Val(ColumnValue(drwLine, "PODID"))
-            .CustomerOrderLineID = Val(ColumnValue(drwLine, "CustomerOrderLineID"))
-            .StockOrderLineID = Val(ColumnValue(drwLine, "StockOrderLineID"))
-            .ChildCNItemLineID = Val(ColumnValue(drwLine, "ChildCNItemLineID"))
+            .ID = Val(clsCommonFunctions.ColumnValue(drwLine, "ID"))
+            .ConsignmentLineID = Val(clsCommonFunctions.ColumnValue(drwLine, "ConsignmentLineID"))
+            .ConsignmentID = Val(clsCommonFunctions.ColumnValue(drwLine, "ConsignmentID"))
+            .ItemNo = Val(clsCommonFunctions.ColumnValue(drwLine, "ItemNo"))
+            .Items = Val(clsCommonFunctions.ColumnValue(drwLine, "Items"))
+            .Pallets = Val(clsCommonFunctions.ColumnValue(drwLine, "Pallets"))
+            .PalletSpaces = Val(clsCommonFunctions.ColumnValue(drwLine, "PalletSpaces"))
+            .Weight = Val(clsCommonFunctions.ColumnValue(drwLine, "Weight"))
+            .Cubic = Val(clsCommonFunctions.ColumnValue(drwLine, "Cubic"))
+            .Width = Val(clsCommonFunctions.ColumnValue(drwLine, "Width"))
+            .Length = Val(clsCommonFunctions.ColumnValue(drwLine, "Length"))
+            .Height = Val(clsCommonFunctions.ColumnValue(drwLine, "Height"))
+            .DGWeightValue = Val(clsCommonFunctions.ColumnValue(drwLine, "DGWeightValue"))
+            .Barcode = clsCommonFunctions.ColumnValue(drwLine, "Barcode")
+            .Barcode2D = clsCommonFunctions.ColumnValue(drwLine, "Barcode2D")
+            .ArticleNumber = clsCommonFunctions.ColumnValue(drwLine, "ArticleNumber")
+            .SerialBatch = clsCommonFunctions.ColumnValue(drwLine, "SerialBatch")
+            If clsCommonFunctions.ColumnValue(drwLine, "LastScanDate") <> "" Then .LastScanDate = CDate(drwLine("LastScanDate"))
+            .PODID = Val(clsCommonFunctions.ColumnValue(drwLine, "PODID"))
+            .CustomerOrderLineID = Val(clsCommonFunctions.ColumnValue(drwLine, "CustomerOrderLineID"))
+            .StockOrderLineID = Val(clsCommonFunctions.ColumnValue(drwLine, "StockOrderLineID"))
+            .ChildCNItemLineID = Val(clsCommonFunctions.ColumnValue(drwLine, "ChildCNItemLineID"))
         End With
         Return typLine
     End Function
@@ -194,10 +194,6 @@ Public Class clsCNItemLine
         Return lstValues
     End Function
 
-    Private Shared Function ColumnValue(ByVal drwRow As DataRow, ByVal sColumn As String) As String
-        If Not drwRow.Table.Columns.Contains(sColumn) OrElse IsDBNull(drwRow(sColumn)) Then Return ""
-        Return drwRow(sColumn).ToString
-    End Function
 #End Region
 
 End Class

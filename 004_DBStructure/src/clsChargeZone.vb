@@ -65,29 +65,25 @@ Public Class clsChargeZone
     Public Shared Function Populate_ChargeZone(ByVal drwZone As DataRow) As cls_ChargeZone
         Dim typChargeZone As New cls_ChargeZone
         With typChargeZone
-            .ID = Val(ColumnValue(drwZone, "ID"))
-            .Code = ColumnValue(drwZone, "Code")
-            .Description = ColumnValue(drwZone, "Description")
-            .FromDepotID = Val(ColumnValue(drwZone, "FromDepotID"))
-            .ToDepotID = Val(ColumnValue(drwZone, "ToDepotID"))
-            .FromDeliveryZoneID = Val(ColumnValue(drwZone, "FromDeliveryZoneID"))
-            .ToDeliveryZoneID = Val(ColumnValue(drwZone, "ToDeliveryZoneID"))
-            .FromAreaID = Val(ColumnValue(drwZone, "FromAreaID"))
-            .ToAreaID = Val(ColumnValue(drwZone, "ToAreaID"))
-            .TransportModeID = Val(ColumnValue(drwZone, "TransportModeID"))
-            .FreightTypeID = Val(ColumnValue(drwZone, "FreightTypeID"))
-            .DebtorID = Val(ColumnValue(drwZone, "DebtorID"))
-            .TransitDays = Val(ColumnValue(drwZone, "TransitDays"))
-            .Active = Val(ColumnValue(drwZone, "Active"))
-            If ColumnValue(drwZone, "LastUpdated") <> "" Then .LastUpdated = CDate(drwZone("LastUpdated"))
+            .ID = Val(clsCommonFunctions.ColumnValue(drwZone, "ID"))
+            .Code = clsCommonFunctions.ColumnValue(drwZone, "Code")
+            .Description = clsCommonFunctions.ColumnValue(drwZone, "Description")
+            .FromDepotID = Val(clsCommonFunctions.ColumnValue(drwZone, "FromDepotID"))
+            .ToDepotID = Val(clsCommonFunctions.ColumnValue(drwZone, "ToDepotID"))
+            .FromDeliveryZoneID = Val(clsCommonFunctions.ColumnValue(drwZone, "FromDeliveryZoneID"))
+            .ToDeliveryZoneID = Val(clsCommonFunctions.ColumnValue(drwZone, "ToDeliveryZoneID"))
+            .FromAreaID = Val(clsCommonFunctions.ColumnValue(drwZone, "FromAreaID"))
+            .ToAreaID = Val(clsCommonFunctions.ColumnValue(drwZone, "ToAreaID"))
+            .TransportModeID = Val(clsCommonFunctions.ColumnValue(drwZone, "TransportModeID"))
+            .FreightTypeID = Val(clsCommonFunctions.ColumnValue(drwZone, "FreightTypeID"))
+            .DebtorID = Val(clsCommonFunctions.ColumnValue(drwZone, "DebtorID"))
+            .TransitDays = Val(clsCommonFunctions.ColumnValue(drwZone, "TransitDays"))
+            .Active = Val(clsCommonFunctions.ColumnValue(drwZone, "Active"))
+            If clsCommonFunctions.ColumnValue(drwZone, "LastUpdated") <> "" Then .LastUpdated = CDate(drwZone("LastUpdated"))
         End With
         Return typChargeZone
     End Function
 
-    Private Shared Function ColumnValue(ByVal drwRow As DataRow, ByVal sColumn As String) As String
-        If Not drwRow.Table.Columns.Contains(sColumn) OrElse IsDBNull(drwRow(sColumn)) Then Return ""
-        Return drwRow(sColumn).ToString
-    End Function
 
     ''' <summary>
     ''' The first zone matching sCondition (a complete clause with its own WHERE over the ChargeZone

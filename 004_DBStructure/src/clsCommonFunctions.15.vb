@@ -142,4 +142,12 @@ Partial Public Class clsCommonFunctions
         IPv4 = 1
         IPv6 = 2
     End Enum
+
+    ''' <summary>
+    ''' The text of column sColumn of a row; "" when the row has no such column or it is NULL.
+    ''' </summary>
+    Friend Shared Function ColumnValue(ByVal drwRow As DataRow, ByVal sColumn As String) As String
+        If Not drwRow.Table.Columns.Contains(sColumn) OrElse IsDBNull(drwRow(sColumn)) Then Return ""
+        Return drwRow(sColumn).ToString
+    End Function
 End Class

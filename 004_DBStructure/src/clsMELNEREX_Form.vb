@@ -79,27 +79,27 @@ Public Class clsMELNEREX_Form
         Dim typForm As New cls_MELNEREX_Form
         Try
             With typForm
-                .ID = Val(ColumnValue(drwForm, "ID"))
-                .MELNEREXBuilderID = Val(ColumnValue(drwForm, "MELNEREXBuilderID"))
-                .MELNEREXReportID = Val(ColumnValue(drwForm, "MELNEREXReportID"))
-                .Name = ColumnValue(drwForm, "Name")
-                .Description = ColumnValue(drwForm, "Description")
-                .Code = ColumnValue(drwForm, "Code")
-                .TypeID = Val(ColumnValue(drwForm, "TypeID"))
-                .DataSourceTypeID = Val(ColumnValue(drwForm, "DataSourceTypeID"))
-                .DataSourceName = ColumnValue(drwForm, "DataSourceName")
-                .IsModified = Val(ColumnValue(drwForm, "IsModified"))
-                .CreatedByID = Val(ColumnValue(drwForm, "CreatedByID"))
-                .UpdatedByID = Val(ColumnValue(drwForm, "UpdatedByID"))
-                If ColumnValue(drwForm, "DateCreated") <> "" Then .DateCreated = CDate(drwForm("DateCreated"))
-                If ColumnValue(drwForm, "DateUpdated") <> "" Then .DateUpdated = CDate(drwForm("DateUpdated"))
-                .Active = Val(ColumnValue(drwForm, "Active"))
-                .ReportItemID = Val(ColumnValue(drwForm, "ReportItemID"))
-                .DesignFilterString = ColumnValue(drwForm, "DesignFilterString")
-                .DesignPreviewRows = Val(ColumnValue(drwForm, "DesignPreviewRows"))
-                .NextFormID = Val(ColumnValue(drwForm, "NextFormID"))
-                .ModuleID = Val(ColumnValue(drwForm, "ModuleID"))
-                .AlwaysPrintNextForm = Val(ColumnValue(drwForm, "AlwaysPrintNextForm"))
+                .ID = Val(clsCommonFunctions.ColumnValue(drwForm, "ID"))
+                .MELNEREXBuilderID = Val(clsCommonFunctions.ColumnValue(drwForm, "MELNEREXBuilderID"))
+                .MELNEREXReportID = Val(clsCommonFunctions.ColumnValue(drwForm, "MELNEREXReportID"))
+                .Name = clsCommonFunctions.ColumnValue(drwForm, "Name")
+                .Description = clsCommonFunctions.ColumnValue(drwForm, "Description")
+                .Code = clsCommonFunctions.ColumnValue(drwForm, "Code")
+                .TypeID = Val(clsCommonFunctions.ColumnValue(drwForm, "TypeID"))
+                .DataSourceTypeID = Val(clsCommonFunctions.ColumnValue(drwForm, "DataSourceTypeID"))
+                .DataSourceName = clsCommonFunctions.ColumnValue(drwForm, "DataSourceName")
+                .IsModified = Val(clsCommonFunctions.ColumnValue(drwForm, "IsModified"))
+                .CreatedByID = Val(clsCommonFunctions.ColumnValue(drwForm, "CreatedByID"))
+                .UpdatedByID = Val(clsCommonFunctions.ColumnValue(drwForm, "UpdatedByID"))
+                If clsCommonFunctions.ColumnValue(drwForm, "DateCreated") <> "" Then .DateCreated = CDate(drwForm("DateCreated"))
+                If clsCommonFunctions.ColumnValue(drwForm, "DateUpdated") <> "" Then .DateUpdated = CDate(drwForm("DateUpdated"))
+                .Active = Val(clsCommonFunctions.ColumnValue(drwForm, "Active"))
+                .ReportItemID = Val(clsCommonFunctions.ColumnValue(drwForm, "ReportItemID"))
+                .DesignFilterString = clsCommonFunctions.ColumnValue(drwForm, "DesignFilterString")
+                .DesignPreviewRows = Val(clsCommonFunctions.ColumnValue(drwForm, "DesignPreviewRows"))
+                .NextFormID = Val(clsCommonFunctions.ColumnValue(drwForm, "NextFormID"))
+                .ModuleID = Val(clsCommonFunctions.ColumnValue(drwForm, "ModuleID"))
+                .AlwaysPrintNextForm = Val(clsCommonFunctions.ColumnValue(drwForm, "AlwaysPrintNextForm"))
                 ._Orig_ID = .ID
                 ._Orig_TypeID = .TypeID
                 If bLite Then Return typForm
@@ -134,12 +134,5 @@ Public Class clsMELNEREX_Form
         Return typForm
     End Function
 
-    ''' <summary>
-    ''' The column's value as text; "" when the row has no such column or holds NULL.
-    ''' </summary>
-    Private Shared Function ColumnValue(ByVal drwRow As DataRow, ByVal sColumn As String) As String
-        If Not drwRow.Table.Columns.Contains(sColumn) OrElse IsDBNull(drwRow(sColumn)) Then Return ""
-        Return drwRow(sColumn).ToString
-    End Function
 
 End Class

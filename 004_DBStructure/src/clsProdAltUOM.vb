@@ -16,43 +16,39 @@ Public Class clsProdAltUOM
                                          " LEFT JOIN [Product] ON [Product].[ID] = [ProdAltUOM].[ProductID] "
 
     ' The text of a column, "" where the row lacks it or holds NULL.
-    Private Shared Function ColumnText(ByVal row As DataRow, ByVal sColumn As String) As String
-        If Not row.Table.Columns.Contains(sColumn) OrElse IsDBNull(row.Item(sColumn)) Then Return ""
-        Return row.Item(sColumn).ToString
-    End Function
 
     Public Shared Function Populate_ProdAltUOM(ByVal row As DataRow, ByVal typConnection As IConnectionVars) As cls_ProdAltUOM
         Dim typProdAltUOM As New cls_ProdAltUOM
         Try
             With typProdAltUOM
-                .ID = CLng(Val(ColumnText(row, "ID")))
-                .PrincipalID = CLng(Val(ColumnText(row, "PrincipalID")))
-                .ProductID = CLng(Val(ColumnText(row, "ProductID")))
-                .UOMID = CLng(Val(ColumnText(row, "UOMID")))
-                .ConversionQty = Val(ColumnText(row, "ConversionQty"))
-                .Length = Val(ColumnText(row, "Length"))
-                .Width = Val(ColumnText(row, "Width"))
-                .Height = Val(ColumnText(row, "Height"))
-                .Volume = Val(ColumnText(row, "Volume"))
-                .Weight = Val(ColumnText(row, "Weight"))
-                .ListPrice = Val(ColumnText(row, "ListPrice"))
-                If ColumnText(row, "ListPriceDate") <> "" Then .ListPriceDate = CDate(row.Item("ListPriceDate"))
-                .Saleable = CType(CInt(Val(ColumnText(row, "Saleable"))), YesNoType)
-                .CostPrice = Val(ColumnText(row, "CostPrice"))
-                .MinFillWeight = Val(ColumnText(row, "MinFillWeight"))
-                .MaxFillWeight = Val(ColumnText(row, "MaxFillWeight"))
-                .TargetWeight = Val(ColumnText(row, "TargetWeight"))
-                .DeclaredWeight = Val(ColumnText(row, "DeclaredWeight"))
-                .Description = ColumnText(row, "Description")
-                .PrincipalBarcode = ColumnText(row, "PrincipalBarcode")
-                .GTINBarcode = ColumnText(row, "GTINBarcode")
-                .SKU = ColumnText(row, "SKU")
-                .IsAltSalesUOM = CType(CInt(Val(ColumnText(row, "IsAltSalesUOM"))), YesNoType)
-                If ColumnText(row, "Active") <> "" Then .Active = CType(CInt(Val(ColumnText(row, "Active"))), YesNoType)
-                .CommodityID = CLng(Val(ColumnText(row, "CommodityID")))
-                ._UOM_Code = ColumnText(row, "UOMCode")
-                ._UOM_Description = ColumnText(row, "UOMDescription")
-                ._ProductCode = ColumnText(row, "ProductCode")
+                .ID = CLng(Val(clsCommonFunctions.ColumnValue(row, "ID")))
+                .PrincipalID = CLng(Val(clsCommonFunctions.ColumnValue(row, "PrincipalID")))
+                .ProductID = CLng(Val(clsCommonFunctions.ColumnValue(row, "ProductID")))
+                .UOMID = CLng(Val(clsCommonFunctions.ColumnValue(row, "UOMID")))
+                .ConversionQty = Val(clsCommonFunctions.ColumnValue(row, "ConversionQty"))
+                .Length = Val(clsCommonFunctions.ColumnValue(row, "Length"))
+                .Width = Val(clsCommonFunctions.ColumnValue(row, "Width"))
+                .Height = Val(clsCommonFunctions.ColumnValue(row, "Height"))
+                .Volume = Val(clsCommonFunctions.ColumnValue(row, "Volume"))
+                .Weight = Val(clsCommonFunctions.ColumnValue(row, "Weight"))
+                .ListPrice = Val(clsCommonFunctions.ColumnValue(row, "ListPrice"))
+                If clsCommonFunctions.ColumnValue(row, "ListPriceDate") <> "" Then .ListPriceDate = CDate(row.Item("ListPriceDate"))
+                .Saleable = CType(CInt(Val(clsCommonFunctions.ColumnValue(row, "Saleable"))), YesNoType)
+                .CostPrice = Val(clsCommonFunctions.ColumnValue(row, "CostPrice"))
+                .MinFillWeight = Val(clsCommonFunctions.ColumnValue(row, "MinFillWeight"))
+                .MaxFillWeight = Val(clsCommonFunctions.ColumnValue(row, "MaxFillWeight"))
+                .TargetWeight = Val(clsCommonFunctions.ColumnValue(row, "TargetWeight"))
+                .DeclaredWeight = Val(clsCommonFunctions.ColumnValue(row, "DeclaredWeight"))
+                .Description = clsCommonFunctions.ColumnValue(row, "Description")
+                .PrincipalBarcode = clsCommonFunctions.ColumnValue(row, "PrincipalBarcode")
+                .GTINBarcode = clsCommonFunctions.ColumnValue(row, "GTINBarcode")
+                .SKU = clsCommonFunctions.ColumnValue(row, "SKU")
+                .IsAltSalesUOM = CType(CInt(Val(clsCommonFunctions.ColumnValue(row, "IsAltSalesUOM"))), YesNoType)
+                If clsCommonFunctions.ColumnValue(row, "Active") <> "" Then .Active = CType(CInt(Val(clsCommonFunctions.ColumnValue(row, "Active"))), YesNoType)
+                .CommodityID = CLng(Val(clsCommonFunctions.ColumnValue(row, "CommodityID")))
+                ._UOM_Code = clsCommonFunctions.ColumnValue(row, "UOMCode")
+                ._UOM_Description = clsCommonFunctions.ColumnValue(row, "UOMDescription")
+                ._ProductCode = clsCommonFunctions.ColumnValue(row, "ProductCode")
             End With
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)

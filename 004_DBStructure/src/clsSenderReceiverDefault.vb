@@ -22,22 +22,22 @@ Public Class clsSenderReceiverDefault
                 Case TrueFalseErrorType.False
                     Dim drwDefault As DataRow = dtsDefaults.Tables(0).Rows(0)
                     With typDefault
-                        .ID = Val(ColumnValue(drwDefault, "ID"))
-                        .SenderID = Val(ColumnValue(drwDefault, "SenderID"))
-                        .ReceiverID = Val(ColumnValue(drwDefault, "ReceiverID"))
-                        .DebtorID = Val(ColumnValue(drwDefault, "DebtorID"))
-                        .ApplyConMinimumFlag = Val(ColumnValue(drwDefault, "ApplyConMinimumFlag"))
-                        .DoNotApplyConMinimumFlag = Val(ColumnValue(drwDefault, "DoNotApplyConMinimumFlag"))
-                        .ApplyHandUnloadFlag = Val(ColumnValue(drwDefault, "ApplyHandUnloadFlag"))
-                        .DoNotApplyHandUnloadFlag = Val(ColumnValue(drwDefault, "DoNotApplyHandUnloadFlag"))
-                        .MandatoryCubicFlag = Val(ColumnValue(drwDefault, "MandatoryCubicFlag"))
-                        .MandatoryWeightFlag = Val(ColumnValue(drwDefault, "MandatoryWeightFlag"))
-                        .ConsolidateInwardConsignments = Val(ColumnValue(drwDefault, "ConsolidateInwardConsignments"))
-                        .Active = Val(ColumnValue(drwDefault, "Active"))
-                        .CreatedByID = Val(ColumnValue(drwDefault, "CreatedByID"))
-                        .UpdatedByID = Val(ColumnValue(drwDefault, "UpdatedByID"))
-                        If ColumnValue(drwDefault, "DateCreated") <> "" Then .DateCreated = CDate(drwDefault("DateCreated"))
-                        If ColumnValue(drwDefault, "LastUpdated") <> "" Then .LastUpdated = CDate(drwDefault("LastUpdated"))
+                        .ID = Val(clsCommonFunctions.ColumnValue(drwDefault, "ID"))
+                        .SenderID = Val(clsCommonFunctions.ColumnValue(drwDefault, "SenderID"))
+                        .ReceiverID = Val(clsCommonFunctions.ColumnValue(drwDefault, "ReceiverID"))
+                        .DebtorID = Val(clsCommonFunctions.ColumnValue(drwDefault, "DebtorID"))
+                        .ApplyConMinimumFlag = Val(clsCommonFunctions.ColumnValue(drwDefault, "ApplyConMinimumFlag"))
+                        .DoNotApplyConMinimumFlag = Val(clsCommonFunctions.ColumnValue(drwDefault, "DoNotApplyConMinimumFlag"))
+                        .ApplyHandUnloadFlag = Val(clsCommonFunctions.ColumnValue(drwDefault, "ApplyHandUnloadFlag"))
+                        .DoNotApplyHandUnloadFlag = Val(clsCommonFunctions.ColumnValue(drwDefault, "DoNotApplyHandUnloadFlag"))
+                        .MandatoryCubicFlag = Val(clsCommonFunctions.ColumnValue(drwDefault, "MandatoryCubicFlag"))
+                        .MandatoryWeightFlag = Val(clsCommonFunctions.ColumnValue(drwDefault, "MandatoryWeightFlag"))
+                        .ConsolidateInwardConsignments = Val(clsCommonFunctions.ColumnValue(drwDefault, "ConsolidateInwardConsignments"))
+                        .Active = Val(clsCommonFunctions.ColumnValue(drwDefault, "Active"))
+                        .CreatedByID = Val(clsCommonFunctions.ColumnValue(drwDefault, "CreatedByID"))
+                        .UpdatedByID = Val(clsCommonFunctions.ColumnValue(drwDefault, "UpdatedByID"))
+                        If clsCommonFunctions.ColumnValue(drwDefault, "DateCreated") <> "" Then .DateCreated = CDate(drwDefault("DateCreated"))
+                        If clsCommonFunctions.ColumnValue(drwDefault, "LastUpdated") <> "" Then .LastUpdated = CDate(drwDefault("LastUpdated"))
                     End With
             End Select
         Catch ex As Exception
@@ -46,9 +46,5 @@ Public Class clsSenderReceiverDefault
         Return typDefault
     End Function
 
-    Private Shared Function ColumnValue(ByVal drwRow As DataRow, ByVal sColumn As String) As String
-        If Not drwRow.Table.Columns.Contains(sColumn) OrElse IsDBNull(drwRow(sColumn)) Then Return ""
-        Return drwRow(sColumn).ToString
-    End Function
 
 End Class

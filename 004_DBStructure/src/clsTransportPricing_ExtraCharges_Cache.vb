@@ -35,20 +35,20 @@ Public Class clsTransportPricing_ExtraCharges_Cache
             If drwRows.Length > 0 Then
                 Dim drwCharge As DataRow = drwRows(0)
                 With typCharge
-                    .ID = Val(ColumnValue(drwCharge, "ID"))
-                    .Code = ColumnValue(drwCharge, "Code")
-                    .Description = ColumnValue(drwCharge, "Description")
-                    .GLAccountID = Val(ColumnValue(drwCharge, "GLAccountID"))
-                    .TypeID = Val(ColumnValue(drwCharge, "TypeID"))
-                    .NonEditable = Val(ColumnValue(drwCharge, "NonEditable"))
-                    .ApplyFuelLevy = Val(ColumnValue(drwCharge, "ApplyFuelLevy"))
-                    .ApplyToMinimum = Val(ColumnValue(drwCharge, "ApplyToMinimum"))
-                    .PricingCodePID = Val(ColumnValue(drwCharge, "PricingCodePID"))
-                    .UseCostCentreFlag = Val(ColumnValue(drwCharge, "UseCostCentreFlag"))
-                    .ManualServiceFlag = Val(ColumnValue(drwCharge, "ManualServiceFlag"))
-                    .Active = Val(ColumnValue(drwCharge, "Active"))
-                    .LastUpdatedUserID = Val(ColumnValue(drwCharge, "LastUpdatedUserID"))
-                    If ColumnValue(drwCharge, "LastUpdated") <> "" Then .LastUpdated = CDate(drwCharge("LastUpdated"))
+                    .ID = Val(clsCommonFunctions.ColumnValue(drwCharge, "ID"))
+                    .Code = clsCommonFunctions.ColumnValue(drwCharge, "Code")
+                    .Description = clsCommonFunctions.ColumnValue(drwCharge, "Description")
+                    .GLAccountID = Val(clsCommonFunctions.ColumnValue(drwCharge, "GLAccountID"))
+                    .TypeID = Val(clsCommonFunctions.ColumnValue(drwCharge, "TypeID"))
+                    .NonEditable = Val(clsCommonFunctions.ColumnValue(drwCharge, "NonEditable"))
+                    .ApplyFuelLevy = Val(clsCommonFunctions.ColumnValue(drwCharge, "ApplyFuelLevy"))
+                    .ApplyToMinimum = Val(clsCommonFunctions.ColumnValue(drwCharge, "ApplyToMinimum"))
+                    .PricingCodePID = Val(clsCommonFunctions.ColumnValue(drwCharge, "PricingCodePID"))
+                    .UseCostCentreFlag = Val(clsCommonFunctions.ColumnValue(drwCharge, "UseCostCentreFlag"))
+                    .ManualServiceFlag = Val(clsCommonFunctions.ColumnValue(drwCharge, "ManualServiceFlag"))
+                    .Active = Val(clsCommonFunctions.ColumnValue(drwCharge, "Active"))
+                    .LastUpdatedUserID = Val(clsCommonFunctions.ColumnValue(drwCharge, "LastUpdatedUserID"))
+                    If clsCommonFunctions.ColumnValue(drwCharge, "LastUpdated") <> "" Then .LastUpdated = CDate(drwCharge("LastUpdated"))
                 End With
             End If
         Catch ex As Exception
@@ -75,9 +75,5 @@ Public Class clsTransportPricing_ExtraCharges_Cache
         Return dtsCharges.Tables(0)
     End Function
 
-    Private Shared Function ColumnValue(ByVal drwRow As DataRow, ByVal sColumn As String) As String
-        If Not drwRow.Table.Columns.Contains(sColumn) OrElse IsDBNull(drwRow(sColumn)) Then Return ""
-        Return drwRow(sColumn).ToString
-    End Function
 
 End Class
