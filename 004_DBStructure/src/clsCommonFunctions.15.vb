@@ -150,4 +150,12 @@ Partial Public Class clsCommonFunctions
         If Not drwRow.Table.Columns.Contains(sColumn) OrElse IsDBNull(drwRow(sColumn)) Then Return ""
         Return drwRow(sColumn).ToString
     End Function
+
+    ''' <summary>
+    ''' A date read from the database; an empty date (Date.MinValue) for NULL or what is no date.
+    ''' </summary>
+    Friend Shared Function ColumnDate(ByVal oValue As Object) As Date
+        If oValue Is Nothing OrElse IsDBNull(oValue) OrElse Not IsDate(oValue) Then Return Nothing
+        Return CDate(oValue)
+    End Function
 End Class

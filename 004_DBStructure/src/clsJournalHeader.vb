@@ -20,12 +20,12 @@ Public Class clsJournalHeader
         Dim sSQL As String = ""
         Try
             With typJournal
-                Dim sCreated As String = If(bNewJournal, "GETDATE()", DateOrNull(.CreatedDate, typConnection))
-                Dim sUpdated As String = If(bNewJournal, "GETDATE()", DateOrNull(.LastUpdateDate, typConnection))
+                Dim sCreated As String = If(bNewJournal, "GETDATE()", typConnection.dbcConnector.Date2SQL(.CreatedDate))
+                Dim sUpdated As String = If(bNewJournal, "GETDATE()", typConnection.dbcConnector.Date2SQL(.LastUpdateDate))
                 sSQL = " INSERT INTO [FMS_JournalHeader] ([" & String.Join("], [", _sColumns) & "]) VALUES ( "
                 sSQL &= typConnection.dbcConnector.Str2SQL(.JournalNo)
                 sSQL &= ", " & .JournalTypeID
-                sSQL &= ", " & DateOrNull(.JournalDate, typConnection)
+                sSQL &= ", " & typConnection.dbcConnector.Date2SQL(.JournalDate)
                 sSQL &= ", " & typConnection.dbcConnector.Str2SQL(.JournalDescription)
                 sSQL &= ", " & typConnection.dbcConnector.Str2SQL(.JournalReference)
                 sSQL &= ", " & typConnection.dbcConnector.Str2SQL(.BatchNo)
@@ -42,9 +42,9 @@ Public Class clsJournalHeader
                 sSQL &= ", " & .CreatedByID
                 sSQL &= ", " & sCreated
                 sSQL &= ", " & .ApprovedByID
-                sSQL &= ", " & DateOrNull(.ApprovedDate, typConnection)
+                sSQL &= ", " & typConnection.dbcConnector.Date2SQL(.ApprovedDate)
                 sSQL &= ", " & .PostedByID
-                sSQL &= ", " & DateOrNull(.PostedDate, typConnection)
+                sSQL &= ", " & typConnection.dbcConnector.Date2SQL(.PostedDate)
                 sSQL &= ", " & If(bNewJournal, .CreatedByID, .LastUpdateByID)
                 sSQL &= ", " & sUpdated
                 sSQL &= " ) "
@@ -56,10 +56,6 @@ Public Class clsJournalHeader
         Return sSQL
     End Function
 
-    Private Shared Function DateOrNull(ByVal dtValue As Date, ByVal typConnection As IConnectionVars) As String
-        If dtValue = Date.MinValue Then Return "NULL"
-        Return typConnection.dbcConnector.Date2SQL(dtValue)
-    End Function
 
     ''' <summary>
     ''' Sets a generated journal's total, date and period once its lines are written.

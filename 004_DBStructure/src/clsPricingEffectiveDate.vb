@@ -30,10 +30,6 @@ Public Class clsPricingEffectiveDate
         Return " SELECT " & SQL_COLUMNS & " FROM [PricingEffectiveDate] " & sWhere & " "
     End Function
 
-    Private Shared Function DateOf(ByVal oValue As Object) As Date
-        If oValue Is Nothing OrElse IsDBNull(oValue) OrElse Not IsDate(oValue) Then Return Nothing
-        Return CDate(oValue)
-    End Function
 
     ''' <summary>
     ''' Row iRow of the first table; an entity with ID 0 when there is none. Columns a query does
@@ -49,17 +45,17 @@ Public Class clsPricingEffectiveDate
                     With typReturn
                         .ID = CLng(Val(drRow("ID").ToString))
                         If Has("PricingHeaderID") Then .PricingHeaderID = CLng(Val(drRow("PricingHeaderID").ToString))
-                        If Has("EffectiveDate") Then .EffectiveDate = DateOf(drRow("EffectiveDate"))
-                        If Has("EndDate") Then .EndDate = DateOf(drRow("EndDate"))
-                        If Has("ReviewDate") Then .ReviewDate = DateOf(drRow("ReviewDate"))
+                        If Has("EffectiveDate") Then .EffectiveDate = clsCommonFunctions.ColumnDate(drRow("EffectiveDate"))
+                        If Has("EndDate") Then .EndDate = clsCommonFunctions.ColumnDate(drRow("EndDate"))
+                        If Has("ReviewDate") Then .ReviewDate = clsCommonFunctions.ColumnDate(drRow("ReviewDate"))
                         If Has("FixedValue") Then .FixedValue = Val(drRow("FixedValue").ToString)
                         If Has("MinimumValue") Then .MinimumValue = Val(drRow("MinimumValue").ToString)
                         If Has("Active") Then .Active = CType(CInt(Val(drRow("Active").ToString)), YesNoType)
                         If Has("Notes") Then .Notes = drRow("Notes").ToString
                         If Has("CreatedByID") Then .CreatedByID = CLng(Val(drRow("CreatedByID").ToString))
-                        If Has("DateCreated") Then .DateCreated = DateOf(drRow("DateCreated"))
+                        If Has("DateCreated") Then .DateCreated = clsCommonFunctions.ColumnDate(drRow("DateCreated"))
                         If Has("UpdatedByID") Then .UpdatedByID = CLng(Val(drRow("UpdatedByID").ToString))
-                        If Has("DateUpdated") Then .DateUpdated = DateOf(drRow("DateUpdated"))
+                        If Has("DateUpdated") Then .DateUpdated = clsCommonFunctions.ColumnDate(drRow("DateUpdated"))
                         If Has("SupplierID") Then .SupplierID = CLng(Val(drRow("SupplierID").ToString))
                         If Has("ClaimAmount") Then .ClaimAmount = CDec(Val(drRow("ClaimAmount").ToString))
                         If Has("MaximumQtyTypeEnum") Then .MaximumQtyTypeEnum = CType(CInt(Val(drRow("MaximumQtyTypeEnum").ToString)), enumMaximumValueType)

@@ -26,10 +26,6 @@ Public Class clsPurchaseCredit
     End Function
 
     ' A date column's value, or Date's default when it is empty.
-    Private Shared Function ToDate(ByVal objValue As Object) As Date
-        If IsDBNull(objValue) OrElse objValue Is Nothing Then Return Nothing
-        Return CDate(objValue)
-    End Function
 
     ''' <summary>The credit of the row, column by column (the supplier, customer and receiver address by their IDs).</summary>
     Public Shared Function Populate_PurchaseCredit(ByVal drRow As DataRow) As cls_PurchaseCredit
@@ -43,9 +39,9 @@ Public Class clsPurchaseCredit
             .ReceiverName = drRow("ReceiverName").ToString
             .RequestPrinted = Val(drRow("RequestPrinted").ToString) <> 0
             .CreditNo = drRow("CreditNo").ToString
-            .CreditDate = ToDate(drRow("CreditDate"))
+            .CreditDate = clsCommonFunctions.ColumnDate(drRow("CreditDate"))
             .ReceiverContactName = drRow("ReceiverContactName").ToString
-            .DeliverByDate = ToDate(drRow("DeliverByDate"))
+            .DeliverByDate = clsCommonFunctions.ColumnDate(drRow("DeliverByDate"))
             .Reference = drRow("Reference").ToString
             .EnteredByID = CLng(Val(drRow("EnteredByID").ToString))
             .RequestedByID = CLng(Val(drRow("RequestedByID").ToString))
@@ -60,7 +56,7 @@ Public Class clsPurchaseCredit
             .CarrierID = CLng(Val(drRow("CarrierID").ToString))
             .DespatchDocketPrinted = Val(drRow("DespatchDocketPrinted").ToString) <> 0
             .PickingSlipPrinted = Val(drRow("PickingSlipPrinted").ToString) <> 0
-            .DespatchDate = ToDate(drRow("DespatchDate"))
+            .DespatchDate = clsCommonFunctions.ColumnDate(drRow("DespatchDate"))
             .ReceiverTelephoneNo = drRow("ReceiverTelephoneNo").ToString
             .ConsignmentRef = drRow("ConsignmentRef").ToString
             .ReceiverAddress.ID = CLng(Val(drRow("ReceiverAddressID").ToString))

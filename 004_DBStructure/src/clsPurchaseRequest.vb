@@ -9,10 +9,6 @@ Imports LANTAVIA.Interfaces
 Public Class clsPurchaseRequest
 
     ' A date column's value, or Date's default when it is empty.
-    Private Shared Function ToDate(ByVal objValue As Object) As Date
-        If IsDBNull(objValue) OrElse objValue Is Nothing Then Return Nothing
-        Return CDate(objValue)
-    End Function
 
     ''' <summary>The request of the row, column by column.</summary>
     Public Shared Function Populate_PurchaseRequest(ByVal drRow As DataRow) As cls_PurchaseRequest
@@ -29,19 +25,19 @@ Public Class clsPurchaseRequest
             .ReceiverName = drRow("ReceiverName").ToString
             .ReceiverContact = drRow("ReceiverContact").ToString
             .ReceiverTelephone = drRow("ReceiverTelephone").ToString
-            .RequiredDate = ToDate(drRow("RequiredDate"))
+            .RequiredDate = clsCommonFunctions.ColumnDate(drRow("RequiredDate"))
             .PrintedFlag = CInt(Val(drRow("PrintedFlag").ToString))
             .StatusID = CLng(Val(drRow("StatusID").ToString))
-            .RequestDate = ToDate(drRow("RequestDate"))
+            .RequestDate = clsCommonFunctions.ColumnDate(drRow("RequestDate"))
             .RequestNotes = drRow("RequestNotes").ToString
             .EmergencyFlag = CType(CInt(Val(drRow("EmergencyFlag").ToString)), YesNoType)
             .EmergencyReasonID = CLng(Val(drRow("EmergencyReasonID").ToString))
             .EnteredByID = CLng(Val(drRow("EnteredByID").ToString))
-            .EnteredDate = ToDate(drRow("EnteredDate"))
+            .EnteredDate = clsCommonFunctions.ColumnDate(drRow("EnteredDate"))
             .ApprovedByID = CLng(Val(drRow("ApprovedByID").ToString))
-            .ApprovedDate = ToDate(drRow("ApprovedDate"))
+            .ApprovedDate = clsCommonFunctions.ColumnDate(drRow("ApprovedDate"))
             .LastUpdatedByID = CLng(Val(drRow("LastUpdatedByID").ToString))
-            .LastUpdated = ToDate(drRow("LastUpdated"))
+            .LastUpdated = clsCommonFunctions.ColumnDate(drRow("LastUpdated"))
         End With
         Return typPurchaseRequest
     End Function

@@ -19,10 +19,6 @@ Public Class clsStockMovement
         Return " SELECT [ID], [" & String.Join("], [", _sColumns) & "] FROM [StockMovement] " & sCondition
     End Function
 
-    Private Shared Function DateOf(ByVal objValue As Object) As Date
-        If IsDBNull(objValue) Then Return Date.MinValue
-        Return CDate(objValue)
-    End Function
 
     Private Shared Function DateOrNull(ByVal dteValue As Date) As Object
         If dteValue = Date.MinValue Then Return DBNull.Value
@@ -36,16 +32,16 @@ Public Class clsStockMovement
             With rowMovement
                 typStockMovement.ID = CLng(.Item("ID"))
                 typStockMovement.StockMovementNo = .Item("StockMovementNo").ToString
-                typStockMovement.StockMovementDate = DateOf(.Item("StockMovementDate"))
+                typStockMovement.StockMovementDate = clsCommonFunctions.ColumnDate(.Item("StockMovementDate"))
                 typStockMovement.PrincipalID = CLng(.Item("PrincipalID"))
                 typStockMovement.FromWarehouseID = CLng(.Item("FromWarehouseID"))
                 typStockMovement.ToWarehouseID = CLng(.Item("ToWarehouseID"))
-                typStockMovement.CreatedDateTime = DateOf(.Item("CreatedDateTime"))
+                typStockMovement.CreatedDateTime = clsCommonFunctions.ColumnDate(.Item("CreatedDateTime"))
                 typStockMovement.UserID = CLng(.Item("UserID"))
                 typStockMovement.StatusID = CLng(.Item("StatusID"))
                 typStockMovement.Reference = .Item("Reference").ToString
                 typStockMovement.Notes = .Item("Notes").ToString
-                typStockMovement.LastUpdated = DateOf(.Item("LastUpdated"))
+                typStockMovement.LastUpdated = clsCommonFunctions.ColumnDate(.Item("LastUpdated"))
                 typStockMovement.FromWhsAreaID = CLng(.Item("FromWhsAreaID"))
                 typStockMovement.FromWorkCentreID = CLng(.Item("FromWorkCentreID"))
                 typStockMovement.ToWhsAreaID = CLng(.Item("ToWhsAreaID"))
@@ -58,9 +54,9 @@ Public Class clsStockMovement
                 typStockMovement.KitBinLocationID = CLng(.Item("KitBinLocationID"))
                 typStockMovement.KitQuantity = CDec(.Item("KitQuantity"))
                 typStockMovement.ConvertProduct = CType(.Item("ConvertProduct"), YesNoType)
-                typStockMovement.MfgDate = DateOf(.Item("MfgDate"))
+                typStockMovement.MfgDate = clsCommonFunctions.ColumnDate(.Item("MfgDate"))
                 typStockMovement.SellPrice = CDec(.Item("SellPrice"))
-                typStockMovement.ActualMovementDate = DateOf(.Item("ActualMovementDate"))
+                typStockMovement.ActualMovementDate = clsCommonFunctions.ColumnDate(.Item("ActualMovementDate"))
                 typStockMovement.PriorityOption = CInt(.Item("PriorityOption"))
                 typStockMovement.IsReplenishmentFlag = CInt(.Item("IsReplenishmentFlag"))
                 typStockMovement.AllowMoveFromPackagesFlag = CType(.Item("AllowMoveFromPackagesFlag"), YesNoType)

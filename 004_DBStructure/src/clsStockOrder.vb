@@ -238,10 +238,6 @@ Partial Public Class clsStockOrder
     End Function
 
     ' A date column's value: NULL for a date never set.
-    Private Shared Function Date2SQLOrNull(dteValue As Date, typConnection As LANTAVIA.Interfaces.IConnectionVars) As String
-        If dteValue = Date.MinValue Then Return "NULL"
-        Return typConnection.dbcConnector.Date2SQL(dteValue)
-    End Function
 
     ''' <summary>
     ''' The UPDATE of the order's header row; LastUpdated and LastUserID take the time and the
@@ -323,11 +319,11 @@ Partial Public Class clsStockOrder
                 sSQL &= ", [HaveEmailedFlag] = " & Str(CDbl(.HaveEmailedFlag))
                 sSQL &= ", [IsTransfer] = " & Str(CDbl(.IsTransfer))
                 sSQL &= ", [GradeID] = " & Str(CDbl(.GradeID))
-                sSQL &= ", [OrderDate] = " & Date2SQLOrNull(.OrderDate, typConnection)
-                sSQL &= ", [DateWanted] = " & Date2SQLOrNull(.DateWanted, typConnection)
-                sSQL &= ", [ETADate] = " & Date2SQLOrNull(.ETADate, typConnection)
-                sSQL &= ", [ReceiptDate] = " & Date2SQLOrNull(.ReceiptDate, typConnection)
-                sSQL &= ", [PickupDate] = " & Date2SQLOrNull(.PickupDate, typConnection)
+                sSQL &= ", [OrderDate] = " & typConnection.dbcConnector.Date2SQL(.OrderDate)
+                sSQL &= ", [DateWanted] = " & typConnection.dbcConnector.Date2SQL(.DateWanted)
+                sSQL &= ", [ETADate] = " & typConnection.dbcConnector.Date2SQL(.ETADate)
+                sSQL &= ", [ReceiptDate] = " & typConnection.dbcConnector.Date2SQL(.ReceiptDate)
+                sSQL &= ", [PickupDate] = " & typConnection.dbcConnector.Date2SQL(.PickupDate)
                 sSQL &= ", [EDIResponsePrincipalWH] = " & typConnection.dbcConnector.Str2SQL(.PrincipalWHCode)
                 sSQL &= " WHERE [ID] = " & .ID
             End With
