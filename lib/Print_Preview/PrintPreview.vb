@@ -49,10 +49,6 @@ Public Class PrintPreview
         End Try
     End Sub
 
-    Public Sub PrintPreview(ByVal sPage As String, ByVal oParent As Object, ByVal dicImages As IDictionary, ByVal typOptions As PrintingOptions)
-        PrintPreview(New String() {sPage}, oParent, dicImages, typOptions)
-    End Sub
-
     Public Sub PrintPreview(ByVal sReportXML As String, ByVal dtsReport As DataSet, ByVal oParent As Object, ByVal dicImages As IDictionary, ByVal typOptions As PrintingOptions)
         PrintPreview(ReportPages(sReportXML, dtsReport), oParent, dicImages, typOptions)
     End Sub
@@ -77,23 +73,11 @@ Public Class PrintPreview
         End Try
     End Sub
 
-    Public Sub PrintToPrinter(ByVal sPages() As String, ByVal oParent As Object, ByVal pdcPrinter As PrintDocument, ByVal dicImages As IDictionary)
-        PrintToPrinter(sPages, oParent, If(pdcPrinter Is Nothing, Nothing, pdcPrinter.PrinterSettings), dicImages)
-    End Sub
-
     ''' <summary>Prints the pages; with bShowDialog the user picks the printer first.</summary>
     Public Sub PrintToPrinter(ByVal sPages() As String, ByVal oParent As Object, ByVal dicImages As IDictionary, ByVal bShowDialog As Boolean)
         Dim pstSettings As New PrinterSettings
         If bShowDialog AndAlso ShowPrintDialog(pstSettings) <> DialogResult.OK Then Exit Sub
         PrintToPrinter(sPages, oParent, pstSettings, dicImages)
-    End Sub
-
-    Public Sub PrintToPrinter(ByVal sDocument As String, ByVal oParent As Object, ByVal dicImages As IDictionary)
-        PrintToPrinter(New String() {sDocument}, oParent, New PrinterSettings, dicImages)
-    End Sub
-
-    Public Sub PrintToPrinter(ByVal sDocument As String, ByVal oParent As Object, ByVal pstSettings As PrinterSettings, ByVal dicImages As IDictionary)
-        PrintToPrinter(New String() {sDocument}, oParent, pstSettings, dicImages)
     End Sub
 
     Public Sub PrintToPrinter(ByVal sReportXML As String, ByVal dtsReport As DataSet, ByVal dicImages As IDictionary, ByVal pstSettings As PrinterSettings)
