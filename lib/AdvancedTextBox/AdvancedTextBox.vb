@@ -1,12 +1,10 @@
 ''' <summary>
 ''' A text box that holds a record: the user types a code (or picks one by browsing) and the box
 ''' looks it up through its DetailsObject or the parameter rows of ParamName, keeping the ID, code
-''' and description. ID_Changed is raised whenever the ID changes.
+''' and description.
 ''' </summary>
 Public Class AdvancedTextBox
     Inherits BaseTextBox
-
-    Public Event ID_Changed(ByVal sender As Object, ByVal e As EventArgs)
 
     Private ReadOnly _typLookup As New clsAdvancedTextBox
     Private _sLookedUpText As String = ""
@@ -113,9 +111,7 @@ Public Class AdvancedTextBox
             Return _typLookup.ID
         End Get
         Set(ByVal Value As Long)
-            If Value = _typLookup.ID Then Exit Property
             _typLookup.ID = Value
-            RaiseEvent ID_Changed(Me, EventArgs.Empty)
         End Set
     End Property
 
@@ -131,7 +127,6 @@ Public Class AdvancedTextBox
 
     ''' <summary>Looks the typed text up; when it matches no single record (or bAlwaysBrowse) the user browses.</summary>
     Public Sub LookupCode(ByVal bAlwaysBrowse As Boolean)
-        Dim lOldID As Long = _typLookup.ID
         Dim bFound As Boolean = False
         If Not bAlwaysBrowse AndAlso Me.Text = "" Then
             _typLookup.Clear()
@@ -143,16 +138,13 @@ Public Class AdvancedTextBox
             End If
         End If
         ShowRecord()
-        If _typLookup.ID <> lOldID Then RaiseEvent ID_Changed(Me, EventArgs.Empty)
     End Sub
 
     ''' <summary>Loads the record of lID (0: of the ID the box holds) and shows it.</summary>
     Public Sub PopulateDetails(Optional ByVal lID As Long = 0)
-        Dim lOldID As Long = _typLookup.ID
         If lID = 0 Then lID = _typLookup.ID
         If lID = 0 OrElse Not _typLookup.Find(lID, "", "", eSearchField.ID) Then _typLookup.Clear()
         ShowRecord()
-        If _typLookup.ID <> lOldID Then RaiseEvent ID_Changed(Me, EventArgs.Empty)
     End Sub
 
     ''' <summary>Shows the code of the record held.</summary>

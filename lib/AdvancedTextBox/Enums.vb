@@ -28,7 +28,6 @@ Public Enum eSearchField
     FullID = ID
     GET_BY_KEY = ID
     ForignKey = ID
-    Formula_ID = ID
     DebtorID = ID
     eFTBSearchByRecordID = ID
     BooleanField1 = ID
