@@ -148,9 +148,10 @@ Public Class clsMulticompany
 
     ''' <summary>
     ''' The connection to the database sDBCode of the settings file, built as the server builds
-    ''' those of its tasks, or Nothing when it cannot be opened.
+    ''' those of its tasks, or Nothing when it cannot be opened. The server's processors
+    ''' (SystemFunction) open theirs here too.
     ''' </summary>
-    Private Shared Function OpenConnection(ByVal sDBCode As String) As IConnectionVars
+    Public Shared Function OpenConnection(ByVal sDBCode As String) As IConnectionVars
         Dim chlHandler As New CentralHandlerLibrary.Handler("LANTAVIA Server Tasks", True, 15000, False, "Log.dat", "")
         Try
             Dim dbcConnector As IDatabaseInterface = clsMulticompany_Common.GetDBConnection(sDBCode)
@@ -167,7 +168,7 @@ Public Class clsMulticompany
         Return Nothing
     End Function
 
-    Private Shared Sub CloseConnection(ByVal typConnection As IConnectionVars)
+    Public Shared Sub CloseConnection(ByVal typConnection As IConnectionVars)
         typConnection.dbcConnector.CloseDatabase()
         typConnection.Dispose()
     End Sub

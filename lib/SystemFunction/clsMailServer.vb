@@ -33,7 +33,7 @@ Public Class clsMailServer
             Catch ex As Exception
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
             Finally
-                clsServerConnection.Close(typConnection)
+                Multicompany.clsMulticompany.CloseConnection(typConnection)
             End Try
         Next
         _tmrMail.Change(TimeSpan.FromSeconds(iInterval_Seconds), Threading.Timeout.InfiniteTimeSpan)

@@ -29,7 +29,7 @@ Public Class clsPrintServer
             Catch ex As Exception
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
             Finally
-                clsServerConnection.Close(typConnection)
+                Multicompany.clsMulticompany.CloseConnection(typConnection)
             End Try
         Next
         _tmrPrint.Change(TimeSpan.FromSeconds(cInterval_Seconds), Threading.Timeout.InfiniteTimeSpan)

@@ -22,30 +22,19 @@ Friend Class clsServerConnection
     End Function
 
     ''' <summary>
-    ''' The connection to the database sDBCode, or Nothing when it cannot be opened.
+    ''' The connection to the database sDBCode (Multicompany's, with DBStructure's globals set up
+    ''' for it), or Nothing when it cannot be opened.
     ''' </summary>
     Friend Shared Function Open(ByVal sDBCode As String) As IConnectionVars
-        Dim chlHandler As New CentralHandlerLibrary.Handler("LANTAVIA Server Tasks", True, 15000, False, "Log.dat", "")
+        Dim typConnection As IConnectionVars = Multicompany.clsMulticompany.OpenConnection(sDBCode)
+        If typConnection Is Nothing Then Return Nothing
         Try
-            Dim dbcConnector As IDatabaseInterface = Multicompany.clsMulticompany_Common.GetDBConnection(sDBCode)
-            If dbcConnector.ConnectionStatus <> LANTAVIA.Enums.EConnectStatusType.eConnected Then Return Nothing
-
-            chlHandler.DatabaseObject = dbcConnector
-            chlHandler.MultiLingualObject = New Multilingual.Processor(Multilingual.Processor.DataSourceType.DataBase, chlHandler)
-            chlHandler.SuppressMessages = True
-            Dim prmParameters As New ManageParameters.clsManageParameters With {.CentralHandler = chlHandler}
-            Dim typConnection As IConnectionVars = DBStructure.clsCommonFunctions.InitialiseConnectionVar(chlHandler, chlHandler.DatabaseObject, chlHandler.MultiLingualObject, prmParameters)
             DBStructure.Mod_GlobalVariables.Initialise(Nothing, typConnection)
             Return typConnection
         Catch ex As Exception
-            chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
         Return Nothing
     End Function
-
-    Friend Shared Sub Close(ByVal typConnection As IConnectionVars)
-        typConnection.dbcConnector.CloseDatabase()
-        typConnection.Dispose()
-    End Sub
 
 End Class
