@@ -32,8 +32,14 @@ Public Enum enumTheme
     Office_2019 = 8
 End Enum
 
-''' <summary>Skin names of the themes.</summary>
+''' <summary>Skin names of the themes, and how a control or form wears one.</summary>
 Friend Module modTheme
+    ''' <summary>Dresses a control or form in eTheme (the default look for enumTheme.Default).</summary>
+    Friend Sub ApplyTheme(ByVal lafLookAndFeel As DevExpress.LookAndFeel.UserLookAndFeel, ByVal eTheme As enumTheme)
+        lafLookAndFeel.UseDefaultLookAndFeel = (eTheme = enumTheme.Default)
+        lafLookAndFeel.SkinName = SkinName(eTheme)
+    End Sub
+
     Friend Function SkinName(ByVal eTheme As enumTheme) As String
         Select Case eTheme
             Case enumTheme.Silver_Grey : Return "Seven Classic"

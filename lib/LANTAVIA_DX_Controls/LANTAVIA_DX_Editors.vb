@@ -26,8 +26,7 @@ Public Class LANTAVIA_DX_Panel
         End Get
         Set(ByVal Value As enumTheme)
             _eTheme = Value
-            Me.LookAndFeel.UseDefaultLookAndFeel = (Value = enumTheme.Default)
-            Me.LookAndFeel.SkinName = SkinName(Value)
+            ApplyTheme(Me.LookAndFeel, Value)
         End Set
     End Property
 
@@ -45,8 +44,7 @@ Public Class LANTAVIA_DX_Groupbox
         End Get
         Set(ByVal Value As enumTheme)
             _eTheme = Value
-            Me.LookAndFeel.UseDefaultLookAndFeel = (Value = enumTheme.Default)
-            Me.LookAndFeel.SkinName = SkinName(Value)
+            ApplyTheme(Me.LookAndFeel, Value)
         End Set
     End Property
 End Class
@@ -246,8 +244,7 @@ Public Class LANTAVIA_DX_Tab
         End Get
         Set(ByVal Value As enumTheme)
             _eTheme = Value
-            Me.LookAndFeel.UseDefaultLookAndFeel = (Value = enumTheme.Default)
-            Me.LookAndFeel.SkinName = SkinName(Value)
+            ApplyTheme(Me.LookAndFeel, Value)
         End Set
     End Property
 

@@ -17,8 +17,7 @@ Public Class LANTAVIA_DX_Textbox
         End Get
         Set(ByVal Value As enumTheme)
             _eTheme = Value
-            Me.LookAndFeel.UseDefaultLookAndFeel = (Value = enumTheme.Default)
-            Me.LookAndFeel.SkinName = SkinName(Value)
+            ApplyTheme(Me.LookAndFeel, Value)
         End Set
     End Property
 
