@@ -22,15 +22,10 @@ Public Class DataGridTextColumn
     Inherits DataGridTextBoxColumn
 End Class
 
-''' <summary>A check box column; NullValue is shown for rows without a value.</summary>
-Public Class DataGridBoolColumn
+''' <summary>A check box column of a grid that selects whole rows; NullValue is shown for rows without a value.</summary>
+Public Class DataGridBoolSelectFullRow
     Inherits DataGridColumnStyle
     Public Property NullValue As Object = DBNull.Value
-End Class
-
-''' <summary>A check box column of a grid that selects whole rows.</summary>
-Public Class DataGridBoolSelectFullRow
-    Inherits DataGridBoolColumn
 End Class
 
 ''' <summary>The column styles of one table shown in an XtraDBGrid.</summary>
