@@ -38,6 +38,8 @@ Friend Module Mod_Start
     ''' </summary>
     Friend Function Initialise() As Boolean
         gchlHandler = New CentralHandlerLibrary.Handler("LANTAVIA", False, 15000, True, "Log.dat", Application.ProductVersion)
+        ' The handler logs errors only into a Log.dat that exists: opened as the log viewer opens it, a new one is made.
+        LogSystem.clsGlobal.ConnectToLogFile("Log.dat")
 
         Dim typServerInfo As New IniFile.cls_ServerInfo
         If Not New IniFile.Processor(gchlHandler).LoadIniFile(typServerInfo, True, False) Then Return False
@@ -64,17 +66,20 @@ Friend Module Mod_Start
     End Function
 
     ''' <summary>
-    ''' Asks for a username and password until SecurityClass.Login accepts them; False when the
-    ''' user cancels.
+    ''' Asks for a username and password until SecurityClass.Login accepts them for an active
+    ''' user; False when the user cancels.
     ''' </summary>
-    Private Function Login() As Boolean
+    Friend Function Login() As Boolean
         Using frmLogin As New frmLogin
             Do While frmLogin.ShowDialog() = DialogResult.OK
-                If gsecSecurity.Login(frmLogin.txtUsername.Text, frmLogin.txtPassword.Text, False) Then
+                If Not gsecSecurity.Login(frmLogin.txtUsername.Text, frmLogin.txtPassword.Text, False) Then
+                    gchlHandler.Msg_Handler("The username or password is not correct.", MsgBoxStyle.Exclamation)
+                ElseIf Not gsecSecurity.CheckUserIsActive(gsecSecurity.UserID) Then
+                    gchlHandler.Msg_Handler("This user is not active.", MsgBoxStyle.Exclamation)
+                Else
                     gchlHandler.UserName = frmLogin.txtUsername.Text
                     Return True
                 End If
-                gchlHandler.Msg_Handler("The username or password is not correct.", MsgBoxStyle.Exclamation)
                 frmLogin.txtPassword.Text = ""
                 frmLogin.ActiveControl = frmLogin.txtPassword
             Loop

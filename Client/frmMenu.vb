@@ -17,7 +17,7 @@ Friend Class frmMenu
         {"mnufunctiongroup_listing", "Function Groups"}, {"mnufunctiongroup_entry", "Function Group - Entry"},
         {"mnuwebfunctiongroup_listing", "Web Function Groups"}, {"mnuwebfunctiongroup_entry", "Web Function Group - Entry"},
         {"mnufunction_listing", "Functions"}, {"mnufunction_edit", "Maintain Functions"}, {"mnuwebfunction_edit", "Maintain Web Functions"},
-        {"mnufunctionitem_entry", "Function - Entry"}, {"mnufunctionusers", "Function Users"},
+        {"mnufunctionusers", "Function Users"},
         {"mnuuserpermissions", "User Permissions"}, {"mnuchangeauthorisation", "Change Authorisation"},
         {"mnupricing_listing", "Pricing Listing"}, {"mnupricing_entry", "Pricing - Entry"},
         {"mnupromotionprice", "Promotion Prices"},
@@ -26,8 +26,7 @@ Friend Class frmMenu
         {"mnucustomerrateprinting", "Customer Rate Printing"},
         {"mnuclientpreferences", "Client Preferences"}, {"mnuclientpreferencesuser_edit", "Client Preferences - User"},
         {"mnuclientprefvalues_listing", "Client Preference Values"},
-        {"mnugetvalue", "Get Value"}, {"mnunumberselection", "Number Selection"}, {"mnuquestionbox", "Question Box"},
-        {"mnutextselection", "Text Selection"}, {"mnulogviewer", "System Log"}}
+        {"mnunumberselection", "Number Selection"}, {"mnutextselection", "Text Selection"}, {"mnulogviewer", "System Log"}}
 
     Private ReadOnly lstScreens As New ListBox With {.Dock = DockStyle.Fill, .DisplayMember = "Value", .ValueMember = "Key"}
 
@@ -48,11 +47,15 @@ Friend Class frmMenu
         AddHandler lstScreens.KeyDown, Sub(sender As Object, e As KeyEventArgs) If e.KeyCode = Keys.Enter Then OpenScreen()
     End Sub
 
-    Private Sub OpenScreen()
+    Friend Sub OpenScreen()
         Try
             If lstScreens.SelectedValue Is Nothing Then Exit Sub
             If lstScreens.SelectedValue.ToString = cChangePassword Then
-                gsecSecurity.ChangePassword().ShowDialog(Me)
+                Using frmPassword As Form = gsecSecurity.ChangePassword()
+                    frmPassword.ShowDialog(Me)
+                End Using
+            ElseIf lstScreens.SelectedValue.ToString = "mnucustomerrateprinting" Then
+                DBStructure.clsDynamicPricing.PrintCustomerPriceList(gtypConnection)
             ElseIf lstScreens.SelectedValue.ToString = "mnuclientpreferences" Then
                 OpenClientPreferences()
             Else
@@ -119,8 +122,6 @@ Friend Class frmMenu
                 frmScreen = New BrataTec.frmFunctionListing
             Case "mnufunction_edit", "mnuwebfunction_edit"
                 frmScreen = New BrataTec.frmFunction With {.WebMode = sMenuName.StartsWith("mnuweb")}
-            Case "mnufunctionitem_entry"
-                frmScreen = New BrataTec.frmFunctionItem
             Case "mnufunctionusers"
                 frmScreen = New BrataTec.frmFunctionUsers
             Case "mnuuserpermissions"
@@ -145,24 +146,20 @@ Friend Class frmMenu
                 frmScreen = New DBStructure.frmPricingMethodPriority(gtypConnection)
             Case "mnurounding"
                 frmScreen = New DBStructure.frmRounding(gtypConnection)
-            Case "mnucustomerrateprinting"
-                frmScreen = New DBStructure.frmCustomerRatePrinting(gtypConnection)
             Case "mnuclientpreferences"
                 frmScreen = New DBStructure.frmClientPreferences(gtypConnection)
             Case "mnuclientpreferencesuser_edit"
                 frmScreen = New DBStructure.frmClientPreferencesUser(gtypConnection)
             Case "mnuclientprefvalues_listing", "mnuclientprefvalues_listbox"
                 frmScreen = New DBStructure.frmClientPrefValuesListing(gtypConnection)
-            Case "mnugetvalue"
-                frmScreen = New DBStructure.frmGetValue With {.ConnectionObject = gtypConnection}
             Case "mnunumberselection"
                 frmScreen = New DBStructure.frmNumberSelection(gtypConnection)
-            Case "mnuquestionbox"
-                frmScreen = New DBStructure.frmQuestionBox With {.ConnectionObject = gtypConnection}
             Case "mnutextselection"
                 frmScreen = New DBStructure.frmTextSelection(gtypConnection)
             Case "mnulogviewer"
                 frmScreen = New LogSystem.frmLogViewer
+            Case Else
+                If frmBrowseListing.Queries.ContainsKey(sMenuName) Then Return New frmBrowseListing(sMenuName)
         End Select
         If frmScreen Is Nothing Then Return Nothing
 

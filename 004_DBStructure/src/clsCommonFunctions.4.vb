@@ -395,13 +395,13 @@ Partial Public Class clsCommonFunctions
     End Function
 
     ''' <summary>
-    ''' Only Invalid and MustEmpty are tested here. Any other test type, including EnhancedInvalid,
-    ''' returns True.
+    ''' Only Invalid (and enValTSpecial, the text selection's, likewise) and MustEmpty are tested
+    ''' here. Any other test type, including EnhancedInvalid, returns True.
     ''' </summary>
     Public Shared Function ValidateStdText(txtValidText As TextBox, sLblText As String, iTestType As eValStdText, typConnection As IConnectionVars) As Boolean
         Try
             ' Invalid means the trimmed text must not be empty.
-            If iTestType = eValStdText.Invalid AndAlso txtValidText.Text.Trim = "" Then
+            If (iTestType = eValStdText.Invalid Or iTestType = eValStdText.enValTSpecial) AndAlso txtValidText.Text.Trim = "" Then
                 typConnection.chlHandler.MLMsg_Handler("stdEmptyInvalid", MsgBoxStyle.Exclamation, {sLblText})
                 SetControlFocus(txtValidText, typConnection)
                 Return False

@@ -32,7 +32,7 @@ Public Class ClientTests
             Assert.True(frmGroup.IsWebGroup)
             Assert.Equal("frmWebFunctionGroup_Edit", frmGroup.Name)
             Assert.IsType(Of DBStructure.frmPricing_Listing)(frmMain.GetForm("mnupricing_listing"))
-            Assert.Null(frmMain.GetForm("mnuIMS_Product_Listbox"))
+            Assert.Null(frmMain.GetForm("mnuUnknown_Listbox"))
         End Using
     End Sub
 
@@ -77,6 +77,127 @@ Public Class ClientTests
             dtpFrom.Value = Today.AddDays(1)
             Assert.DoesNotContain("second entry", lstShown())
             frmLog.Close()
+        End Using
+    End Sub
+
+    ''' <summary>Runs acnForm once on the first shown form of type T (a modal dialog the code under test opens).</summary>
+    Private Shared Sub WhenShown(Of T As Form)(ByVal acnForm As Action(Of T))
+        Dim hndIdle As EventHandler = Nothing
+        hndIdle = Sub()
+                      Dim frmShown As T = Application.OpenForms.OfType(Of T).FirstOrDefault(Function(frm) frm.Visible)
+                      If frmShown Is Nothing Then Exit Sub
+                      RemoveHandler Application.Idle, hndIdle
+                      acnForm(frmShown)
+                  End Sub
+        AddHandler Application.Idle, hndIdle
+    End Sub
+
+    <Fact>
+    Public Sub Browse_ListsTheNamesTableRows_AndFillsTheBoxWithTheChosenOne()
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [Debtor] ([DebtorNo], [DebtorName]) VALUES ('CUST01', 'Harbour Foods'), ('CUST02', 'Northside Traders')"))
+        Assert.True(gsecSecurity.Login("admin", "admin", False))
+        Using frmMain As New frmMenu
+            gchlHandler.ApplicationObject = frmMain
+            Dim frmPromotion As Form = frmMain.GetMenuForm("mnupromotionprice", True)
+            Dim txtCustomer As LANTAVIA_DX_Controls.LANTAVIA_DX_Textbox_Advanced = frmPromotion.Controls.Find("txtCustomer", True).Single
+            Dim lstShown As New List(Of String)
+            WhenShown(Of frmBrowseListing)(Sub(frmListing)
+                                               Dim dgvRows As DataGridView = frmListing.Controls.Find("grdListing", True).Single.Controls.OfType(Of DataGridView).Single
+                                               lstShown.AddRange(dgvRows.Rows.Cast(Of DataGridViewRow).Select(Function(dgr) dgr.Cells.Cast(Of DataGridViewCell).Where(Function(dgc) dgc.Visible).Select(Function(dgc) dgc.FormattedValue.ToString).Aggregate(Function(a, b) a & " " & b)))
+                                               dgvRows.CurrentCell = dgvRows.Rows(1).Cells.Cast(Of DataGridViewCell).First(Function(dgc) dgc.Visible)
+                                               CType(frmListing.Controls.Find("btnOK", True).Single, Button).PerformClick()
+                                           End Sub)
+            txtCustomer.LookupCode(True)
+            Assert.Equal({"CUST01 Harbour Foods", "CUST02 Northside Traders"}, lstShown)
+            Assert.Equal("CUST02", txtCustomer.Text)
+            Assert.Equal(2L, txtCustomer.ID)
+            frmPromotion.Close()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Login_RefusesAnInactiveUser()
+        Dim sHash As String = "leaver" & ChrW(&HFD) & "pw"
+        Assert.True(New CommonLibrary.Encryption("CommonLibrary.Encryption").HashText(sHash))
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [User] ([Username], [Active], [PasswordHash], [RestrictWarehouses]) VALUES (@Username, 0, @Hash, 0)",
+                                                        New Hashtable From {{"@Username", "leaver"}, {"@Hash", sHash}}))
+        Dim iShown As Integer = 0
+        ' Each showing of the login is answered once: the inactive user's name and password, then Cancel.
+        Dim hndIdle As EventHandler = Sub()
+                                          Dim frmShown As frmLogin = Application.OpenForms.OfType(Of frmLogin).FirstOrDefault(Function(frm) frm.Visible)
+                                          If frmShown Is Nothing OrElse frmShown.Tag IsNot Nothing Then Exit Sub
+                                          iShown += 1
+                                          frmShown.Tag = iShown
+                                          frmShown.txtUsername.Text = "leaver"
+                                          frmShown.txtPassword.Text = "pw"
+                                          frmShown.BeginInvoke(Sub()
+                                                                   frmShown.Tag = Nothing
+                                                                   frmShown.DialogResult = If(iShown = 1, DialogResult.OK, DialogResult.Cancel)
+                                                               End Sub)
+                                      End Sub
+        AddHandler Application.Idle, hndIdle
+        Try
+            gchlHandler.GetMessageHistory()
+            Assert.False(Mod_Start.Login())
+        Finally
+            RemoveHandler Application.Idle, hndIdle
+        End Try
+        Assert.Equal(2, iShown)
+        Assert.Contains("not active", gchlHandler.GetMessageHistory())
+    End Sub
+
+    <Fact>
+    Public Sub Start_CreatesLogDat_SoTheHandlerLogsErrors()
+        LogSystem.clsGlobal.gdbcConnector.CloseDatabase()
+        File.Delete(Path.Combine(_sFolder, "Log.dat"))
+        Assert.True(Mod_Start.Initialise())
+        gchlHandler.SuppressMessages = True
+        Assert.True(File.Exists(Path.Combine(_sFolder, "Log.dat")))
+        gchlHandler.Err_Handler("ClientTests", New Exception("a logged error"))
+        Dim dtsLog As DataSet = LogSystem.clsGlobal.gdbcConnector.GetDataSet("SELECT [Description] FROM [SystemLog]")
+        Assert.Contains(dtsLog.Tables(0).Rows.Cast(Of DataRow), Function(drw) drw("Description").ToString.Contains("a logged error"))
+    End Sub
+
+    <Fact>
+    Public Sub TextSelection_RefusesAnEmptyText_WithTheMessagesText()
+        Assert.True(gsecSecurity.Login("admin", "admin", False))
+        Using frmMain As New frmMenu
+            gchlHandler.ApplicationObject = frmMain
+            Dim frmText As DBStructure.frmTextSelection = frmMain.GetMenuForm("mnutextselection", True)
+            Dim btnSave As Button = frmText.Controls.Find("btnSave", True).Single
+            gchlHandler.GetMessageHistory()
+            btnSave.PerformClick()
+            Assert.False(frmText.Successful)
+            Assert.True(frmText.Visible)
+            Dim sShown As String = gchlHandler.GetMessageHistory()
+            Assert.DoesNotContain("stdEmptyInvalid", sShown)
+            Assert.Contains(frmText.SelectionText, sShown)
+            frmText.Controls.Find("txtText", True).Single.Text = "Damaged"
+            btnSave.PerformClick()
+            Assert.True(frmText.Successful)
+            Assert.Equal("Damaged", frmText.EnteredText)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Menu_ChangePasswordIsDisposedOnceClosed_AndNoLineOpensABareDialog()
+        Assert.True(gsecSecurity.Login("admin", "admin", False))
+        Using frmMain As New frmMenu
+            gchlHandler.ApplicationObject = frmMain
+            frmMain.Show()
+            Dim lstScreens As ListBox = frmMain.Controls.OfType(Of ListBox).Single
+            Dim lstLines As List(Of String) = lstScreens.Items.Cast(Of Object).Select(Function(oItem) lstScreens.GetItemText(oItem)).ToList
+            Assert.DoesNotContain("Question Box", lstLines)
+            Assert.DoesNotContain("Get Value", lstLines)
+            Assert.DoesNotContain("Function - Entry", lstLines)
+            Dim frmPassword As Form = Nothing
+            WhenShown(Of BrataTec.frmChangePassword)(Sub(frmShown)
+                                                          frmPassword = frmShown
+                                                          frmShown.Close()
+                                                      End Sub)
+            lstScreens.SelectedIndex = lstLines.IndexOf("Change Password")
+            frmMain.OpenScreen()
+            Assert.True(frmPassword.IsDisposed)
         End Using
     End Sub
 
