@@ -4768,6 +4768,132 @@ GO
 
 -- Messaging and integration: e-mail, notifications, imports
 
+-- Report printing: report designs and their images (clsPrintingFormat, clsPrintingFormat_ML,
+-- clsPrinting, clsImages), which report each form prints (clsFormsReportFormat, clsLANTAVIAForms),
+-- and the schedules of timed tasks (clsTaskSchedule, clsTaskScheduleDayTime, cls_MELNEREX_Schedule).
+CREATE TABLE [PrintingFormat] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Name] nvarchar(255) NULL,
+    [Report] nvarchar(max) NULL,
+    [SQL_Statement] nvarchar(max) NULL,
+    [LastUpdated] datetime NULL,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [IsModified] int NOT NULL DEFAULT 0,
+    [DoNotRelease] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PrintingFormat_ML] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PrintingFormatID] bigint NOT NULL DEFAULT 0,
+    [Report] nvarchar(max) NULL,
+    [LanguageID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [Images] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Name] nvarchar(255) NULL,
+    [Filename] nvarchar(255) NULL,
+    [ImageContent] varbinary(max) NULL,
+    [Width] float NOT NULL DEFAULT 0,
+    [Height] float NOT NULL DEFAULT 0,
+    [Size] float NOT NULL DEFAULT 0,
+    [ReleaseTypeID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [DateEntered] datetime NULL
+)
+GO
+
+CREATE TABLE [PrintingImage] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PrintingFormatID] bigint NOT NULL DEFAULT 0,
+    [ImageID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FormsReportFormat] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SystemModuleID] bigint NOT NULL DEFAULT 0,
+    [ReportItemID] bigint NOT NULL DEFAULT 0,
+    [UseReportFormatID] bigint NOT NULL DEFAULT 0,
+    [MELNEREXFormID] bigint NOT NULL DEFAULT 0,
+    [DefaultOutputTypeID] bigint NOT NULL DEFAULT 0,
+    [FormOverrideID] bigint NOT NULL DEFAULT 0,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [UpdatedByID] bigint NOT NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [DateUpdated] datetime NULL,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [TaskSchedule] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TaskType] int NOT NULL DEFAULT 0,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NULL,
+    [Enabled] int NOT NULL DEFAULT 0,
+    [RunNow] int NOT NULL DEFAULT 0,
+    [RunNowRequested] datetime NULL,
+    [DateLastRun] datetime NULL,
+    [DateLastRunCompleted] datetime NULL,
+    [DateLastRunSkipped] datetime NULL
+)
+GO
+
+CREATE TABLE [TaskScheduleDayTime] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TaskScheduleID] bigint NOT NULL DEFAULT 0,
+    [SchedDay] int NOT NULL DEFAULT 0,
+    [DayOfWeek] int NOT NULL DEFAULT 0,
+    [TimeFrom] nvarchar(20) NULL,
+    [TimeTo] nvarchar(20) NULL,
+    [ShortMonthDayActionID] bigint NOT NULL DEFAULT 0,
+    [WeekendActionID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TaskScheduleConfig] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TaskScheduleID] bigint NOT NULL DEFAULT 0,
+    [ConfigKey] nvarchar(100) NULL,
+    [ConfigValue] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [TaskScheduleGroups] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TaskScheduleID] bigint NOT NULL DEFAULT 0,
+    [ScheduledTaskGroupID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+-- The views every report form reads beside its data (clsLANTAVIAForms, clsMELNEREX_Common):
+-- the company's details with its postal address, the same for Bookstore installs, and one row
+-- a user for the "Print Info" table, which the query filters by UserID.
+CREATE VIEW [_ivCompanyInfo] AS
+SELECT [CompanyInfo].[ID], [CompanyInfo].[Name], [CompanyInfo].[TradingName],
+       [Address].[Address], [Address].[Suburb], [Address].[State], [Address].[Postcode] AS [PostCode],
+       [CompanyInfo].[PostalContact], [CompanyInfo].[OperationContact], [CompanyInfo].[TelephoneNo],
+       [CompanyInfo].[FaxNo], [CompanyInfo].[EmailAddress], [CompanyInfo].[ABN], [CompanyInfo].[WebAddress],
+       [CompanyInfo].[CompBranch]
+FROM [CompanyInfo]
+LEFT JOIN [Address] ON [Address].[ID] = [CompanyInfo].[PostalAddressID]
+GO
+
+CREATE VIEW [_ivCompanyInfo_Thai] AS
+SELECT * FROM [_ivCompanyInfo]
+GO
+
+CREATE VIEW [_ivPrintInfo] AS
+SELECT [ID] AS [UserID], [Username], [Name], GETDATE() AS [PrintDate]
+FROM [User]
+GO
+
 -- Document templates: letters e-mailed to a debtor (clsDocumentTemplate, clsEmail_DocumentTemplate)
 CREATE TABLE [DocumentTemplate] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
