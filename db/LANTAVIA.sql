@@ -66,6 +66,7 @@ CREATE TABLE [Param] (
     [TextField7] nvarchar(255) NULL, [TextField8] nvarchar(255) NULL, [TextField9] nvarchar(255) NULL,
     [TextField10] nvarchar(255) NULL, [TextField11] nvarchar(255) NULL, [TextField12] nvarchar(255) NULL,
     [TextField13] nvarchar(255) NULL, [TextField14] nvarchar(255) NULL, [TextField15] nvarchar(255) NULL,
+    [TextField21] nvarchar(255) NULL,
     [DateField1] datetime NULL, [DateField2] datetime NULL, [DateField3] datetime NULL,
     [DateField4] datetime NULL, [DateField5] datetime NULL,
     [Active] int NOT NULL DEFAULT 1,
@@ -4892,6 +4893,132 @@ GO
 CREATE VIEW [_ivPrintInfo] AS
 SELECT [ID] AS [UserID], [Username], [Name], GETDATE() AS [PrintDate]
 FROM [User]
+GO
+
+-- Imports: templates that map a file's columns to system fields, code mappings, and the
+-- parameter descriptions (each parameter list's fields and what they reference) that imports and
+-- sync read (clsImportTemplate, clsImportTemplateMapping, clsImportMapping, clsImportTemplates,
+-- clsParamVar, clsSync, clsSyncConfig).
+CREATE TABLE [ImportTemplate] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Name] nvarchar(255) NULL,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [FileType] int NOT NULL DEFAULT 0,
+    [FileStructure] int NOT NULL DEFAULT 0,
+    [ImportType] int NOT NULL DEFAULT 0,
+    [IsDefault] int NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [GroupByColumnName] nvarchar(255) NULL,
+    [CreatedDate] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [LastUpdatedBy] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ImportTemplateMapping] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ImportTemplateID] bigint NOT NULL DEFAULT 0,
+    [LineType] int NOT NULL DEFAULT 0,
+    [SourceName] nvarchar(255) NULL,
+    [SystemField] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [ImportMapping] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [MappingType] int NOT NULL DEFAULT 0,
+    [MappingData] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [Numfield1] float NOT NULL DEFAULT 0,
+    [Flagfield1] int NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [CreatedDate] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdatedDate] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ParamDescHeader] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ParamName] nvarchar(100) NULL,
+    [Description] nvarchar(255) NULL,
+    [Editable] int NOT NULL DEFAULT 1,
+    [PartlyEditableFlag] int NOT NULL DEFAULT 0,
+    [GroupID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [OrderBy] nvarchar(255) NULL,
+    [Notes] nvarchar(max) NULL,
+    [EnteredDate] datetime NULL,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUpdatedByID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ParamDescField] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ParamDescHeaderID] bigint NOT NULL DEFAULT 0,
+    [FieldType] int NOT NULL DEFAULT 0,
+    [FieldCounter] int NOT NULL DEFAULT 0,
+    [Mandatory] int NOT NULL DEFAULT 0,
+    [Position] int NOT NULL DEFAULT 0,
+    [Width] int NOT NULL DEFAULT 0,
+    [Height] int NOT NULL DEFAULT 0,
+    [ShowInList] int NOT NULL DEFAULT 0,
+    [ReferenceFlag] int NOT NULL DEFAULT 0,
+    [RefParamID] bigint NOT NULL DEFAULT 0,
+    [RefNonParamID] bigint NOT NULL DEFAULT 0,
+    [UniqueFlag] int NOT NULL DEFAULT 0,
+    [UserMaintainableFlag] int NOT NULL DEFAULT 0,
+    [Name] nvarchar(255) NULL,
+    [Comments] nvarchar(max) NULL,
+    [DateFormat] nvarchar(50) NULL
+)
+GO
+
+-- The web and file exports' log of each notification sent (clsNotificationLog), and the
+-- receivers of each SMS in the SMS log (clsSendSMS and its providers).
+CREATE TABLE [NotificationLog] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [NotificationID] bigint NOT NULL DEFAULT 0,
+    [DocumentTypeID] bigint NOT NULL DEFAULT 0,
+    [DocumentID] bigint NOT NULL DEFAULT 0,
+    [HTTPStatusCode] int NOT NULL DEFAULT 0,
+    [Request] nvarchar(max) NULL,
+    [Response] nvarchar(max) NULL,
+    [Message] nvarchar(max) NULL,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [CreateByID] bigint NOT NULL DEFAULT 0,
+    [CreateDate] datetime NULL
+)
+GO
+
+CREATE TABLE [SMSLogLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SMSLogID] bigint NOT NULL DEFAULT 0,
+    [TelephoneNo] nvarchar(50) NULL,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [ExternalMessageID] nvarchar(255) NULL,
+    [ErrorMessage] nvarchar(max) NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL
+)
+GO
+
+-- Telephone numbers of debtors, creditors, users and the like (ReferenceType and ReferenceID
+-- name the owner; clsTelephone).
+CREATE TABLE [Telephone] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TelephoneTypeID] bigint NOT NULL DEFAULT 0,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [ReferenceType] int NOT NULL DEFAULT 0,
+    [TelephoneNo] nvarchar(50) NULL,
+    [IsDefault] int NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NULL
+)
 GO
 
 -- Document templates: letters e-mailed to a debtor (clsDocumentTemplate, clsEmail_DocumentTemplate)
