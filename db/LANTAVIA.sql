@@ -5021,6 +5021,1833 @@ CREATE TABLE [Telephone] (
 )
 GO
 
+-- Data Wizard (MELNEREX): builders with their views and fields, reports with their columns and
+-- criteria, the user views, and per-record form overrides (clsMELNEREX_*, cls_MELNEREX_*).
+CREATE TABLE [MELNEREX_Builder] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Name] nvarchar(255) NULL,
+    [Description] nvarchar(max) NULL,
+    [UseManualSQLString] int NOT NULL DEFAULT 0,
+    [ManualSQLString] nvarchar(max) NULL,
+    [dxFilterString] nvarchar(max) NULL,
+    [sqlFilterString] nvarchar(max) NULL,
+    [TypeID] bigint NOT NULL DEFAULT 0,
+    [IsModified] int NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [CreatedDate] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [ModuleID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MELNEREX_Builder_View] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Name] nvarchar(255) NULL,
+    [MELNEREXBuilderID] bigint NOT NULL DEFAULT 0,
+    [ViewAlias] nvarchar(255) NULL,
+    [ViewOrder] int NOT NULL DEFAULT 0,
+    [JoinType] int NOT NULL DEFAULT 0,
+    [JoinToViewID] bigint NOT NULL DEFAULT 0,
+    [JoinToField] nvarchar(255) NULL,
+    [JoinFromField] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [MELNEREX_Builder_Field] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [MELNEREXBuilderID] bigint NOT NULL DEFAULT 0,
+    [MELNEREXBuilderViewID] bigint NOT NULL DEFAULT 0,
+    [Name] nvarchar(255) NULL,
+    [FieldAlias] nvarchar(255) NULL,
+    [IncludeInSearch] int NOT NULL DEFAULT 0,
+    [AdvancedSearchType] int NOT NULL DEFAULT 0,
+    [TotalPerPage] int NOT NULL DEFAULT 0,
+    [DefaultSearch] int NOT NULL DEFAULT 0,
+    [FieldOrder] int NOT NULL DEFAULT 0,
+    [SortBy] int NOT NULL DEFAULT 0,
+    [SortAscending] int NOT NULL DEFAULT 0,
+    [SupressInReport] int NOT NULL DEFAULT 0,
+    [TotalFunction] int NOT NULL DEFAULT 0,
+    [SortOrder] int NOT NULL DEFAULT 0,
+    [Width] int NOT NULL DEFAULT 0,
+    [SqlDataType] int NOT NULL DEFAULT 0,
+    [IsVirtual] int NOT NULL DEFAULT 0,
+    [VirtualString] nvarchar(255) NULL,
+    [DisplayFormat] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [MELNEREX_Report] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [MELNEREXBuilderID] bigint NOT NULL DEFAULT 0,
+    [Name] nvarchar(255) NULL,
+    [Description] nvarchar(max) NULL,
+    [OperatorType] int NOT NULL DEFAULT 0,
+    [TypeID] bigint NOT NULL DEFAULT 0,
+    [IsModified] int NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [CreatedDate] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [ExportXLSX] int NOT NULL DEFAULT 0,
+    [ExportPDF] int NOT NULL DEFAULT 0,
+    [ExportHTML] int NOT NULL DEFAULT 0,
+    [ExportTXT] int NOT NULL DEFAULT 0,
+    [ExportFileName] nvarchar(255) NULL,
+    [ExportTXTFieldSeperator] nvarchar(255) NULL,
+    [ExportFileExtension] nvarchar(255) NULL,
+    [ExportTXTFileIncludesHeaders] int NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [AutoRowHeight] int NOT NULL DEFAULT 0,
+    [FitColumnsToWindow] int NOT NULL DEFAULT 0,
+    [ShowGroupFooters] int NOT NULL DEFAULT 0,
+    [ModuleID] bigint NOT NULL DEFAULT 0,
+    [ExportFilePath] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [MELNEREX_Report_Column] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [MELNEREXReportID] bigint NOT NULL DEFAULT 0,
+    [ColumnName] nvarchar(255) NULL,
+    [AbsoluteIndex] int NOT NULL DEFAULT 0,
+    [VisibleIndex] int NOT NULL DEFAULT 0,
+    [ColumnTypeName] nvarchar(255) NULL,
+    [FormatString] nvarchar(255) NULL,
+    [GroupIndex] int NOT NULL DEFAULT 0,
+    [GroupInterval] nvarchar(255) NULL,
+    [HeaderDisplayFormat] nvarchar(255) NULL,
+    [HeaderSummaryType] int NOT NULL DEFAULT 0,
+    [HeaderFormat] nvarchar(255) NULL,
+    [FooterName] nvarchar(255) NULL,
+    [FooterSummaryType] int NOT NULL DEFAULT 0,
+    [FooterFormat] nvarchar(255) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [ColumnWidth] int NOT NULL DEFAULT 0,
+    [ColumnSummaryType] int NOT NULL DEFAULT 0,
+    [ColumnSummaryFormat] nvarchar(255) NULL,
+    [Sortorder] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MELNEREX_Report_Criteria] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [MELNEREXReportID] bigint NOT NULL DEFAULT 0,
+    [IsMainCriteria] int NOT NULL DEFAULT 0,
+    [FieldAlias] nvarchar(255) NULL,
+    [SearchTypeEnum] int NOT NULL DEFAULT 0,
+    [SearchString] nvarchar(255) NULL,
+    [RangeFrom] nvarchar(255) NULL,
+    [RangeTo] nvarchar(255) NULL,
+    [UseFromDate] int NOT NULL DEFAULT 0,
+    [DateFrom] datetime NULL,
+    [UseToDate] int NOT NULL DEFAULT 0,
+    [DateTo] datetime NULL,
+    [SqlDataType] int NOT NULL DEFAULT 0,
+    [AdvancedSearchType] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MELNEREX_View] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Name] nvarchar(255) NULL,
+    [Description] nvarchar(max) NULL,
+    [SQL_Statement] nvarchar(max) NULL,
+    [Notes] nvarchar(max) NULL,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [DateEntered] datetime NULL
+)
+GO
+
+CREATE TABLE [MELNEREX_FormsOverride] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ReportItemID] bigint NOT NULL DEFAULT 0,
+    [OverrideID] bigint NOT NULL DEFAULT 0,
+    [RefTypeID] bigint NOT NULL DEFAULT 0,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [MELNEREXFormID] bigint NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [CreatedDate] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdatedDate] datetime NULL,
+    [LastUpdatedByID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+-- Timed tasks and imports: task runs with their exceptions and actions, column mappings of
+-- imported files, file transfer steps, the automated test set-up (clsTaskHeader, clsTaskException,
+-- clsTaskActions, clsTaskColumnMapping*, clsDT_Action, clsTaskSchedulerTestConfiguration).
+CREATE TABLE [TaskHeader] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TaskScheduleID] bigint NOT NULL DEFAULT 0,
+    [TaskTypeID] bigint NOT NULL DEFAULT 0,
+    [ProcessStart] datetime NULL,
+    [Processed] int NOT NULL DEFAULT 0,
+    [Exceptions] int NOT NULL DEFAULT 0,
+    [ProcessEnd] datetime NULL,
+    [FileName] nvarchar(255) NULL,
+    [Report] nvarchar(max) NULL,
+    [Warnings] int NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TaskException] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TaskHeaderID] bigint NOT NULL DEFAULT 0,
+    [FileLineNo] bigint NOT NULL DEFAULT 0,
+    [Exception] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [TaskActions] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ActionType] int NOT NULL DEFAULT 0,
+    [ReferenceType] int NOT NULL DEFAULT 0,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [Status] int NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [ProcessedDate] datetime NULL,
+    [Notes] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [TaskColumnMappingHeader] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ScheduledTaskID] bigint NOT NULL DEFAULT 0,
+    [PrincipalID] bigint NOT NULL DEFAULT 0,
+    [FileFormat] nvarchar(255) NULL,
+    [CreatedDate] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUpdatedByID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [TaskColumnMapping] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [HeaderID] bigint NOT NULL DEFAULT 0,
+    [ColumnID] bigint NOT NULL DEFAULT 0,
+    [ColumnIn] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [DT_Action] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Action] bigint NOT NULL DEFAULT 0,
+    [IPAddress] nvarchar(255) NULL,
+    [JobID] bigint NOT NULL DEFAULT 0,
+    [Password] nvarchar(255) NULL,
+    [PortNo] int NOT NULL DEFAULT 0,
+    [SequenceNo] int NOT NULL DEFAULT 0,
+    [SourceDirectory] nvarchar(255) NULL,
+    [SourceFile] nvarchar(255) NULL,
+    [TargetDirectory] nvarchar(255) NULL,
+    [TargetFile] nvarchar(255) NULL,
+    [TransferType] int NOT NULL DEFAULT 0,
+    [Username] nvarchar(255) NULL,
+    [UseSSLEncryption] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [DT_ActionType] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Enum] int NOT NULL DEFAULT 0,
+    [Code] nvarchar(50) NULL
+)
+GO
+
+CREATE TABLE [DT_TransferType] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Enum] int NOT NULL DEFAULT 0,
+    [Code] nvarchar(50) NULL
+)
+GO
+
+CREATE TABLE [SYS_TaskScheduleAutomatedTestConfiguration] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TestName] nvarchar(255) NULL,
+    [XMLSettingsFileName] nvarchar(255) NULL,
+    [Database] nvarchar(255) NULL,
+    [SchedulerInstance] nvarchar(255) NULL,
+    [TaskName] nvarchar(255) NULL,
+    [ClassName] nvarchar(255) NULL,
+    [InputFilePath] nvarchar(255) NULL,
+    [OutputFilePath] nvarchar(255) NULL,
+    [CompareOutputFilePath] nvarchar(255) NULL,
+    [ClientName] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [EDI_ProcessingLog] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DocumentID] bigint NOT NULL DEFAULT 0,
+    [EDIType] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [DataMapDesignLayout] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Attribute] nvarchar(255) NULL,
+    [DataMapSelectID] bigint NOT NULL DEFAULT 0,
+    [TableName] nvarchar(255) NULL,
+    [TableTypeEnum] int NOT NULL DEFAULT 0,
+    [Value] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [EventSetupTemplate] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Active] int NOT NULL DEFAULT 1,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [TemplateName] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [WebUserPasswordRequest] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [WebUserID] bigint NOT NULL DEFAULT 0,
+    [RequestID] uniqueidentifier NULL,
+    [RequestDateTime] datetime NULL
+)
+GO
+
+-- System: menus and their icons, login and reprint audits, archiving, numbers, barcodes, serial
+-- ports, saved selections, widgets, release notes, time zones, address corrections, documents.
+CREATE TABLE [MenuStructure] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [GUID] uniqueidentifier NULL,
+    [MenuItemTypeEnum] int NOT NULL DEFAULT 0,
+    [MenuName] nvarchar(255) NULL,
+    [CustomDocumentID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(max) NULL,
+    [SortingPosition] int NOT NULL DEFAULT 0,
+    [ParentID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastNTUserName] nvarchar(255) NULL,
+    [LastUpdatedID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [SuperUserOnly] int NOT NULL DEFAULT 0,
+    [Level] int NOT NULL DEFAULT 0,
+    [CustomCreatedByID] bigint NOT NULL DEFAULT 0,
+    [CustomDateCreated] datetime NULL,
+    [CustomUpdatedByID] bigint NOT NULL DEFAULT 0,
+    [CustomDateUpdated] datetime NULL,
+    [SearchField1Text] nvarchar(max) NULL,
+    [ImageNameID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MenuIcon] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ThemeID] bigint NOT NULL DEFAULT 0,
+    [ImageNameID] bigint NOT NULL DEFAULT 0,
+    [ImageData] varbinary(max) NULL,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [MimeType] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [LoginAudit] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [IPAddress] nvarchar(255) NULL,
+    [MachineName] nvarchar(255) NULL,
+    [VersionNumber] nvarchar(255) NULL,
+    [LoginTime] datetime NULL,
+    [LogoutTime] datetime NULL,
+    [ScreenWidth] int NOT NULL DEFAULT 0,
+    [ScreenHeight] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [RePrintAuditLog] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ReportItem] int NOT NULL DEFAULT 0,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [ReprintReasonID] bigint NOT NULL DEFAULT 0,
+    [ManualReason] nvarchar(255) NULL,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [AuthorisationUserID] bigint NOT NULL DEFAULT 0,
+    [PrintWhen] datetime NULL,
+    [PrintCount] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ScriptErrors] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ErrorDescription] nvarchar(max) NULL,
+    [DocumentNo] nvarchar(50) NULL,
+    [DocumentType] int NOT NULL DEFAULT 0,
+    [WhenLogged] datetime NULL
+)
+GO
+
+CREATE TABLE [ArchiveSetup] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ArchiveDatabaseName] nvarchar(255) NULL,
+    [LinkedServerName] nvarchar(255) NULL,
+    [IPAddress] nvarchar(255) NULL,
+    [PortNo] int NOT NULL DEFAULT 0,
+    [UserName] nvarchar(255) NULL,
+    [Password] nvarchar(255) NULL,
+    [LastRunDate] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ArchiveTableGroup] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(max) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [ModuleID] bigint NOT NULL DEFAULT 0,
+    [AlwaysPurgeOnlyFlag] int NOT NULL DEFAULT 0,
+    [PurgeOnlyDefaultFlag] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ArchiveGroupSetup] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ArchiveTableGroupID] bigint NOT NULL DEFAULT 0,
+    [MonthsToKeep] int NOT NULL DEFAULT 0,
+    [ArchiveFlag] int NOT NULL DEFAULT 0,
+    [PurgeOnlyFlag] int NOT NULL DEFAULT 0,
+    [LastArchiveSucceededFlag] int NOT NULL DEFAULT 0,
+    [LastArchivedDate] datetime NULL,
+    [ArchivedUpToDate] datetime NULL,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [ArchiveTable] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ArchiveTableGroupID] bigint NOT NULL DEFAULT 0,
+    [GroupMasterFlag] int NOT NULL DEFAULT 0,
+    [IsModified] int NOT NULL DEFAULT 0,
+    [TableName] nvarchar(255) NULL,
+    [ParentTableName] nvarchar(255) NULL,
+    [ParentFieldName] nvarchar(255) NULL,
+    [ChildFieldName] nvarchar(255) NULL,
+    [ArchiveDateFieldName] nvarchar(255) NULL,
+    [ArchiveInActiveOnlyFlag] int NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [CommonNumber] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DocNumber] nvarchar(50) NULL,
+    [WhenGenerated] datetime NULL
+)
+GO
+
+CREATE TABLE [BarcodeNumber] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Barcode] nvarchar(255) NULL,
+    [WhenGenerated] datetime NULL
+)
+GO
+
+CREATE TABLE [BarCodeInfo] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Name] nvarchar(255) NULL,
+    [Symbology] int NOT NULL DEFAULT 0,
+    [CharSet] int NOT NULL DEFAULT 0,
+    [ShowText] int NOT NULL DEFAULT 0,
+    [AutoModule] int NOT NULL DEFAULT 0,
+    [ModuleWidth] decimal(18,6) NOT NULL DEFAULT 0,
+    [Width] decimal(18,6) NOT NULL DEFAULT 0,
+    [Height] decimal(18,6) NOT NULL DEFAULT 0,
+    [Orientation] int NOT NULL DEFAULT 0,
+    [Alignment] int NOT NULL DEFAULT 0,
+    [FontSize] decimal(18,6) NOT NULL DEFAULT 0,
+    [ShowParentheses] int NOT NULL DEFAULT 0,
+    [FontStyle] int NOT NULL DEFAULT 0,
+    [TextAlignment] int NOT NULL DEFAULT 0,
+    [Font] nvarchar(255) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [IsModified] int NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [UserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [BarCodeRead] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Active] int NOT NULL DEFAULT 1,
+    [CanBeCustomerProductCode] int NOT NULL DEFAULT 0,
+    [CanBeSupplierProductCode] int NOT NULL DEFAULT 0,
+    [CharForBatchDate] nvarchar(255) NULL,
+    [CharForBatchLot] nvarchar(255) NULL,
+    [CharForGrade] nvarchar(255) NULL,
+    [CharForProduct] nvarchar(255) NULL,
+    [CharForProductBarcode] nvarchar(255) NULL,
+    [CharForProductPart2] nvarchar(255) NULL,
+    [CharForProductPart3] nvarchar(255) NULL,
+    [CharForProductPart4] nvarchar(255) NULL,
+    [CharForQuantity] nvarchar(255) NULL,
+    [CharForSerialNo] nvarchar(255) NULL,
+    [CharForUOM] nvarchar(255) NULL,
+    [CharForUseBy] nvarchar(255) NULL,
+    [Code] nvarchar(255) NULL,
+    [DefinitionDisplay] nvarchar(max) NULL,
+    [Description] nvarchar(max) NULL,
+    [LastUpdated] datetime NULL,
+    [LongDescription] nvarchar(max) NULL,
+    [MapConstants] nvarchar(255) NULL,
+    [MapFields] nvarchar(255) NULL,
+    [MaxLength] int NOT NULL DEFAULT 0,
+    [MinLength] int NOT NULL DEFAULT 0,
+    [SpecificPrincipalID] bigint NOT NULL DEFAULT 0,
+    [SpecificSupplierID] bigint NOT NULL DEFAULT 0,
+    [UserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [UnmatchedBarcodes] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Barcode] nvarchar(255) NULL,
+    [BarcodeScanLogID] bigint NOT NULL DEFAULT 0,
+    [ScanWhen] datetime NULL
+)
+GO
+
+CREATE TABLE [ComPortCommands] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BufferSize] int NOT NULL DEFAULT 0,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(max) NULL,
+    [ComPort] nvarchar(255) NULL,
+    [BaudRate] nvarchar(255) NULL,
+    [Databits] nvarchar(255) NULL,
+    [Parity] nvarchar(255) NULL,
+    [StopBits] nvarchar(255) NULL,
+    [ComMessage] nvarchar(max) NULL,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [LastUpdated] datetime NULL,
+    [Created] datetime NULL
+)
+GO
+
+CREATE TABLE [SelectionHeader] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProgramsReference] nvarchar(255) NULL,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(max) NULL,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [SelectionDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SelectionHeaderID] bigint NOT NULL DEFAULT 0,
+    [ProgramsFieldName] nvarchar(255) NULL,
+    [FieldDescription] nvarchar(max) NULL,
+    [Value1] nvarchar(255) NULL,
+    [Value2] nvarchar(255) NULL,
+    [Value3] nvarchar(255) NULL,
+    [Value4] nvarchar(255) NULL,
+    [Value5] nvarchar(255) NULL,
+    [Value6] nvarchar(255) NULL,
+    [SelectionType] nvarchar(255) NULL,
+    [Value1ID] bigint NOT NULL DEFAULT 0,
+    [Value2ID] bigint NOT NULL DEFAULT 0,
+    [Value3ID] bigint NOT NULL DEFAULT 0,
+    [Value4ID] bigint NOT NULL DEFAULT 0,
+    [Value5ID] bigint NOT NULL DEFAULT 0,
+    [Value6ID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [Widget] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(max) NULL,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [DateEntered] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [WidgetLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [WidgetID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [Textifled1] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [ReleaseNotes] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TFSChangeSetID] int NOT NULL DEFAULT 0,
+    [DeveloperText] nvarchar(max) NULL,
+    [ClientText] nvarchar(max) NULL,
+    [clientprefs] nvarchar(255) NULL,
+    [ChangeDate] datetime NULL,
+    [VersionNo] nvarchar(255) NULL,
+    [ModuleName] nvarchar(255) NULL,
+    [UserName] nvarchar(255) NULL,
+    [Screen] nvarchar(255) NULL,
+    [Bug] bit NOT NULL DEFAULT 0,
+    [QANotes] nvarchar(max) NULL,
+    [LPTaskURL] nvarchar(255) NULL,
+    [LANTAVIASupportNo] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [TimeZone] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Offset] int NOT NULL DEFAULT 0,
+    [DSTUsedFlag] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TimeZoneDSTDate] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TimeZoneID] bigint NOT NULL DEFAULT 0,
+    [StartDate] datetime NULL,
+    [EndDate] datetime NULL
+)
+GO
+
+CREATE TABLE [AddressCorrection] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Name] nvarchar(255) NULL,
+    [Address] nvarchar(255) NULL,
+    [Suburb] nvarchar(255) NULL,
+    [PostCode] nvarchar(255) NULL,
+    [StateCode] nvarchar(255) NULL,
+    [CountryCode] nvarchar(255) NULL,
+    [StateIDFix] bigint NOT NULL DEFAULT 0,
+    [CountryIDFix] bigint NOT NULL DEFAULT 0,
+    [NameFix] nvarchar(255) NULL,
+    [AddressFix] nvarchar(255) NULL,
+    [SuburbFix] nvarchar(255) NULL,
+    [PostCodeFix] nvarchar(255) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [OpenTimes] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Type] int NOT NULL DEFAULT 0,
+    [SenderReceiverID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(max) NULL,
+    [StartDayEnum] int NOT NULL DEFAULT 0,
+    [StartTime] datetime NULL,
+    [StartDayID] bigint NOT NULL DEFAULT 0,
+    [EndDayEnum] int NOT NULL DEFAULT 0,
+    [EndTime] datetime NULL,
+    [EndDayID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SenderReceiverDepot] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SenderReceiverID] bigint NOT NULL DEFAULT 0,
+    [DepotID] bigint NOT NULL DEFAULT 0,
+    [AreaID] bigint NOT NULL DEFAULT 0,
+    [Distance] float NOT NULL DEFAULT 0,
+    [IsDefault] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SignatureImage] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ImageContent] varbinary(max) NULL,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [ReferenceTypeEnum] int NOT NULL DEFAULT 0,
+    [InvoiceID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [DocumentMaster] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CRMNoteID] bigint NOT NULL DEFAULT 0,
+    [DocumentPath] nvarchar(255) NULL,
+    [DocumentName] nvarchar(255) NULL,
+    [CreateByID] bigint NOT NULL DEFAULT 0,
+    [CreateDate] datetime NULL,
+    [GroupID] bigint NOT NULL DEFAULT 0,
+    [ReferenceID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [DocumentFile] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [LocalName] nvarchar(255) NULL,
+    [NameOnServer] nvarchar(255) NULL,
+    [SavedDate] datetime NULL,
+    [Version] int NOT NULL DEFAULT 0,
+    [DocumentFileType] nvarchar(255) NULL,
+    [Description] nvarchar(max) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [Documentation] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DocumentationNo] nvarchar(255) NULL,
+    [DocumentationType] int NOT NULL DEFAULT 0,
+    [ModuleID] bigint NOT NULL DEFAULT 0,
+    [VersionStart] float NOT NULL DEFAULT 0,
+    [VersionEnd] float NOT NULL DEFAULT 0,
+    [InternalUse] int NOT NULL DEFAULT 0,
+    [Name] nvarchar(255) NULL,
+    [Notes] nvarchar(max) NULL,
+    [Documentation] nvarchar(255) NULL,
+    [Status] int NOT NULL DEFAULT 0,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [LastUpdatedID] bigint NOT NULL DEFAULT 0,
+    [LastUpdatedDate] datetime NULL
+)
+GO
+
+CREATE TABLE [DG_EPGDocument] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Document] varbinary(max) NULL,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(max) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [DateEntered] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [ThirdPartyDocument] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BillToAccount] nvarchar(255) NULL,
+    [CreatePDF] int NOT NULL DEFAULT 0,
+    [Currency] nvarchar(255) NULL,
+    [DateCreated] datetime NULL,
+    [DiscountPercent] decimal(18,6) NOT NULL DEFAULT 0,
+    [DiscountTotal] decimal(18,6) NOT NULL DEFAULT 0,
+    [DocumentStorageCatID] bigint NOT NULL DEFAULT 0,
+    [DueDateText] nvarchar(max) NULL,
+    [HeaderNote] nvarchar(max) NULL,
+    [FooterNote] nvarchar(max) NULL,
+    [LastUpdated] datetime NULL,
+    [LinkedToDocReference] bigint NOT NULL DEFAULT 0,
+    [OurDebtorID] bigint NOT NULL DEFAULT 0,
+    [OurDocReferenceID] bigint NOT NULL DEFAULT 0,
+    [OurDocReferenceType] int NOT NULL DEFAULT 0,
+    [SubTotal] decimal(18,6) NOT NULL DEFAULT 0,
+    [InvoiceDate] datetime NULL,
+    [InvoiceNumber] nvarchar(255) NULL,
+    [OrderNumber] nvarchar(255) NULL,
+    [Warehouse] nvarchar(255) NULL,
+    [BillToAddressID] bigint NOT NULL DEFAULT 0,
+    [BillToName] nvarchar(255) NULL,
+    [BillToContactName] nvarchar(255) NULL,
+    [BillToTelephoneNo] nvarchar(255) NULL,
+    [DestinationAddressID] bigint NOT NULL DEFAULT 0,
+    [DestinationName] nvarchar(255) NULL,
+    [Carrier] nvarchar(255) NULL,
+    [SalesRep] nvarchar(255) NULL,
+    [PaymentTerms] nvarchar(255) NULL,
+    [TaxTotal] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [ThirdPartyDocumentLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductNumber] nvarchar(255) NULL,
+    [ProductDescription] nvarchar(max) NULL,
+    [Quantity] float NOT NULL DEFAULT 0,
+    [ThirdPartyDocumentID] bigint NOT NULL DEFAULT 0,
+    [ProductWarehouse] nvarchar(255) NULL,
+    [UnitOfMeasure] nvarchar(255) NULL,
+    [UnitPrice] decimal(18,6) NOT NULL DEFAULT 0,
+    [PriceUOM] nvarchar(255) NULL,
+    [DiscountPercent] decimal(18,6) NOT NULL DEFAULT 0,
+    [SubTotal] decimal(18,6) NOT NULL DEFAULT 0,
+    [TaxTotal] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalAmount] decimal(18,6) NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [RMS_Records] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [RecordNo] nvarchar(255) NULL,
+    [Title] nvarchar(255) NULL,
+    [Subject] nvarchar(255) NULL,
+    [Reference] nvarchar(255) NULL,
+    [Creator] nvarchar(255) NULL,
+    [BarCode] nvarchar(255) NULL,
+    [RFID] nvarchar(255) NULL,
+    [Description] nvarchar(max) NULL,
+    [ParentID] bigint NOT NULL DEFAULT 0,
+    [ActStatusID] bigint NOT NULL DEFAULT 0,
+    [CurStatusID] bigint NOT NULL DEFAULT 0,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [LocationID] bigint NOT NULL DEFAULT 0,
+    [SignoutID] bigint NOT NULL DEFAULT 0,
+    [DueDate] datetime NULL,
+    [RecordTypeID] bigint NOT NULL DEFAULT 0,
+    [ProjectID] bigint NOT NULL DEFAULT 0,
+    [CategoryID] bigint NOT NULL DEFAULT 0,
+    [ClassificationID] bigint NOT NULL DEFAULT 0,
+    [OwnerID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [DisposalID] bigint NOT NULL DEFAULT 0,
+    [LanguageID] bigint NOT NULL DEFAULT 0,
+    [SecurityLevelID] bigint NOT NULL DEFAULT 0,
+    [Tab1ID] bigint NOT NULL DEFAULT 0,
+    [Tab2ID] bigint NOT NULL DEFAULT 0,
+    [Tab3ID] bigint NOT NULL DEFAULT 0,
+    [Tab4ID] bigint NOT NULL DEFAULT 0,
+    [Tab5ID] bigint NOT NULL DEFAULT 0,
+    [UserField1ID] bigint NOT NULL DEFAULT 0,
+    [UserField2ID] bigint NOT NULL DEFAULT 0,
+    [UserField3ID] bigint NOT NULL DEFAULT 0,
+    [UserField4ID] bigint NOT NULL DEFAULT 0,
+    [UserField5ID] bigint NOT NULL DEFAULT 0,
+    [ReservationID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [RecordImage] varbinary(max) NULL
+)
+GO
+
+-- Support desk and CRM: support notes with their lines, tasks, histories and incident details,
+-- their documents, and prospects (clsSupport*, clsIssuesEmail, clsSupportEmail, clsProspect).
+CREATE TABLE [Support_Notes] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TxnNo] nvarchar(255) NULL,
+    [TxnDate] datetime NULL,
+    [TxnTime] datetime NULL,
+    [EnteredDate] datetime NULL,
+    [EstCompDate] datetime NULL,
+    [CompletedDate] datetime NULL,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [Contact] nvarchar(255) NULL,
+    [SupplierContact] nvarchar(255) NULL,
+    [ReportedBy] nvarchar(max) NULL,
+    [AllocatedToID] bigint NOT NULL DEFAULT 0,
+    [FollowUpByID] bigint NOT NULL DEFAULT 0,
+    [CustReference] nvarchar(255) NULL,
+    [CategoryID] bigint NOT NULL DEFAULT 0,
+    [PriorityID] bigint NOT NULL DEFAULT 0,
+    [ClassID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [FinStatusID] bigint NOT NULL DEFAULT 0,
+    [ModDescription] nvarchar(max) NULL,
+    [ModDetailDescription] nvarchar(max) NULL,
+    [NoteDescription] nvarchar(max) NULL,
+    [FollowUpDescription] nvarchar(max) NULL,
+    [Detail] nvarchar(max) NULL,
+    [FixDetail] nvarchar(max) NULL,
+    [SpecificationDoc] nvarchar(255) NULL,
+    [TotalHrs] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargeableFlag] int NOT NULL DEFAULT 0,
+    [EmailedToLP] int NOT NULL DEFAULT 0,
+    [ChargeByFlag] int NOT NULL DEFAULT 0,
+    [SingleUnitChargeFlag] int NOT NULL DEFAULT 0,
+    [EffectPeriodicSupportFlag] int NOT NULL DEFAULT 0,
+    [ChargeHrs] float NOT NULL DEFAULT 0,
+    [ChargeRate] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargeSub] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargeGST] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargeAmt] decimal(18,6) NOT NULL DEFAULT 0,
+    [SupportIncAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [InvoiceID] bigint NOT NULL DEFAULT 0,
+    [InvoiceTotal] decimal(18,6) NOT NULL DEFAULT 0,
+    [InvoiceDate] datetime NULL,
+    [InvoiceDesc] nvarchar(255) NULL,
+    [ExternalSysLink] nvarchar(255) NULL,
+    [ExternalSysEmailLink] nvarchar(255) NULL,
+    [StatusNote] nvarchar(max) NULL,
+    [FollowupDate] datetime NULL,
+    [CreatedDateTime] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [CreatedByUserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdatedByUserID] bigint NOT NULL DEFAULT 0,
+    [NumRemindersSent] bigint NOT NULL DEFAULT 0,
+    [LastReminderSent] datetime NULL,
+    [EmailedToTRL] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SupportLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SupportNoteID] bigint NOT NULL DEFAULT 0,
+    [LineType] int NOT NULL DEFAULT 0,
+    [TypeID] bigint NOT NULL DEFAULT 0,
+    [TransactionDate] datetime NULL,
+    [LineDetail] nvarchar(max) NULL,
+    [Hours] float NOT NULL DEFAULT 0,
+    [Rate] float NOT NULL DEFAULT 0,
+    [Extension] float NOT NULL DEFAULT 0,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [SupportTask] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SupportNotesID] bigint NOT NULL DEFAULT 0,
+    [Detail] nvarchar(max) NULL,
+    [CodeID] bigint NOT NULL DEFAULT 0,
+    [ProgressionID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [AssignedTo] bigint NOT NULL DEFAULT 0,
+    [EnteredBy] bigint NOT NULL DEFAULT 0,
+    [UpdatedBy] bigint NOT NULL DEFAULT 0,
+    [FollowUpDate] datetime NULL,
+    [CompletionDate] datetime NULL,
+    [CompletionDate_Estimation] datetime NULL,
+    [EnteredDate] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [NumRemindersSent] bigint NOT NULL DEFAULT 0,
+    [LastReminderSent] datetime NULL
+)
+GO
+
+CREATE TABLE [SupportActivityHistory] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SupportNoteID] bigint NOT NULL DEFAULT 0,
+    [StartDate] datetime NULL,
+    [EndDate] datetime NULL,
+    [StatusChangedByID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SupportFollowUpHistory] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SupportNoteID] bigint NOT NULL DEFAULT 0,
+    [FollowUpDate] datetime NULL,
+    [FollowUpAllocateToID] bigint NOT NULL DEFAULT 0,
+    [FollowUpPriorityID] bigint NOT NULL DEFAULT 0,
+    [FollowUpStatusID] bigint NOT NULL DEFAULT 0,
+    [FollowUpEnteredByID] bigint NOT NULL DEFAULT 0,
+    [FollowUpDescription] nvarchar(max) NULL,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [SupportStatusHistory] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SupportNoteID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [StatusChangedDate] datetime NULL,
+    [StatusChangedByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [SupportIncidentDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SupportNotesID] bigint NOT NULL DEFAULT 0,
+    [IssueRelatedToEnum] int NOT NULL DEFAULT 0,
+    [ProductCode] nvarchar(255) NULL,
+    [ProductDesc] nvarchar(255) NULL,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [BatchSerial] nvarchar(255) NULL,
+    [BatchSerialID] bigint NOT NULL DEFAULT 0,
+    [UseByDate] datetime NULL,
+    [MFGDate] datetime NULL,
+    [TimeReceived] datetime NULL,
+    [Notes] nvarchar(max) NULL,
+    [IncidentNumber] nvarchar(255) NULL,
+    [ProgressionStatusID] bigint NOT NULL DEFAULT 0,
+    [DetailHistory] nvarchar(max) NULL,
+    [SupplierID] bigint NOT NULL DEFAULT 0,
+    [IssueTypeID] bigint NOT NULL DEFAULT 0,
+    [Comp_ProductCode] nvarchar(255) NULL,
+    [Comp_ProductDesc] nvarchar(255) NULL,
+    [Comp_ProductID] bigint NOT NULL DEFAULT 0,
+    [Comp_BatchSerial] nvarchar(255) NULL,
+    [Comp_BatchSerialID] bigint NOT NULL DEFAULT 0,
+    [Comp_UseByDate] datetime NULL,
+    [Comp_MFGDate] datetime NULL,
+    [ClassID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [Document_Support_Note] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SupportNoteID] bigint NOT NULL DEFAULT 0,
+    [DocumentPath] nvarchar(255) NULL,
+    [DocumentName] nvarchar(255) NULL,
+    [CreateByID] bigint NOT NULL DEFAULT 0,
+    [CreateDate] datetime NULL
+)
+GO
+
+CREATE TABLE [CRM_Prospect] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProspectNo] nvarchar(50) NULL,
+    [ProspectName] nvarchar(255) NULL,
+    [PostalAddressID] bigint NOT NULL DEFAULT 0,
+    [PostalContactPerson] nvarchar(255) NULL
+)
+GO
+
+-- Point of sale: tills and their floats, screens, groups and their controls, terminals, employee
+-- groups, activity log, loyalty customers (clsPOS*, clsTill*, clsLoyaltyCustomer*).
+CREATE TABLE [Till] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(max) NULL,
+    [BankAccountID] bigint NOT NULL DEFAULT 0,
+    [PrinterID] bigint NOT NULL DEFAULT 0,
+    [CashDrawerID] bigint NOT NULL DEFAULT 0,
+    [CashBalance] float NOT NULL DEFAULT 0,
+    [CutPaperID] bigint NOT NULL DEFAULT 0,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [LastUpdated] datetime NULL,
+    [Created] datetime NULL,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [PettyCashBankAccountID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TillRegisterFloat] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TillRegisterID] bigint NOT NULL DEFAULT 0,
+    [DenominationID] bigint NOT NULL DEFAULT 0,
+    [PaymentMethodID] bigint NOT NULL DEFAULT 0,
+    [Quantity] bigint NOT NULL DEFAULT 0,
+    [IsClosingBalance] int NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [UpdatedBy] bigint NOT NULL DEFAULT 0,
+    [ApprovedBy] bigint NOT NULL DEFAULT 0,
+    [Amount] decimal(18,6) NOT NULL DEFAULT 0,
+    [Reference] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [POSScreen] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AdditionalLogging] bit NOT NULL DEFAULT 0,
+    [LaybyWithheldPercentage] decimal(18,6) NOT NULL DEFAULT 0,
+    [Description] nvarchar(max) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [Barcode] nvarchar(255) NULL,
+    [ScreenName] nvarchar(255) NULL,
+    [Name] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [POSGroup] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Name] nvarchar(255) NULL,
+    [Description] nvarchar(max) NULL,
+    [PreviousGroupName] nvarchar(255) NULL,
+    [POSScreenID] bigint NOT NULL DEFAULT 0,
+    [DisplayName] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [POSGroupScreen] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [POSScreenID] bigint NOT NULL DEFAULT 0,
+    [POSGroupID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [POSFunction] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [POSGroupID] bigint NOT NULL DEFAULT 0,
+    [Name] nvarchar(255) NULL,
+    [Description] nvarchar(max) NULL,
+    [ShortcutKey] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [POSClickFunction] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [State] int NOT NULL DEFAULT 0,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [ReferenceTypeID] bigint NOT NULL DEFAULT 0,
+    [ClickFunction] nvarchar(255) NULL,
+    [Sequence] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [ApplyToObject] nvarchar(255) NULL,
+    [FullDescription] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [POSAttribute] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [Changed] bit NOT NULL DEFAULT 0,
+    [AttributeName] nvarchar(255) NULL,
+    [AttributeValue] nvarchar(255) NULL,
+    [LastUpdated] datetime NULL,
+    [ReferenceTypeID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [POSGrid] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SQLStatementName] nvarchar(max) NULL,
+    [POSGroupID] bigint NOT NULL DEFAULT 0,
+    [Name] nvarchar(255) NULL,
+    [Description] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [POSImage] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [POSGroupID] bigint NOT NULL DEFAULT 0,
+    [Name] nvarchar(255) NULL,
+    [Description] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [POSLabel] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [POSGroupID] bigint NOT NULL DEFAULT 0,
+    [Name] nvarchar(255) NULL,
+    [Description] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [POSTextbox] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [POSGroupID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(max) NULL,
+    [Name] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [POSTreeList] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [POSGroupID] bigint NOT NULL DEFAULT 0,
+    [Name] nvarchar(255) NULL,
+    [Description] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [POSTerminalGroup] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Name] nvarchar(255) NULL,
+    [Description] nvarchar(max) NULL,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [POSTerminalGroupMachine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [POSScreenGroupID] bigint NOT NULL DEFAULT 0,
+    [MachineName] nvarchar(255) NULL,
+    [FriendlyName] nvarchar(255) NULL,
+    [TillID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [POSTerminalGroupID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [POSTerminalGroupScreen] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [POSScreenGroupID] bigint NOT NULL DEFAULT 0,
+    [POSScreenGroupName] nvarchar(255) NULL,
+    [POSScreenID] bigint NOT NULL DEFAULT 0,
+    [ScreenName] nvarchar(255) NULL,
+    [POSTerminalGroupID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [POSEmployeeGroup] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Description] nvarchar(max) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [NotLoggedInGroup] int NOT NULL DEFAULT 0,
+    [Name] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [POSEmployeeGroupEmployee] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [POSEmployeeGroupID] bigint NOT NULL DEFAULT 0,
+    [EmployeeID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [POSEmployeeGroupFunction] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [POSEmployeeGroupID] bigint NOT NULL DEFAULT 0,
+    [ReferenceTypeID] bigint NOT NULL DEFAULT 0,
+    [ReferenceID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [POSActivityLog] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [EmployeeID] bigint NOT NULL DEFAULT 0,
+    [POSActivityID] int NOT NULL DEFAULT 0,
+    [TillRegisterID] bigint NOT NULL DEFAULT 0,
+    [ActivityTime] datetime NULL,
+    [SalesOrderID] bigint NOT NULL DEFAULT 0,
+    [ReferenceTypeID] bigint NOT NULL DEFAULT 0,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [LoyaltyCustomer] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [AddressID] bigint NOT NULL DEFAULT 0,
+    [Code] nvarchar(255) NULL,
+    [FirstName] nvarchar(255) NULL,
+    [Surname] nvarchar(255) NULL,
+    [Points] bigint NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [PreferredStaffID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [TaxExempt] int NOT NULL DEFAULT 0,
+    [Business] int NOT NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [UpdatedByID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [LoyaltyCustomerCard] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [LoyaltyCustomerID] bigint NOT NULL DEFAULT 0,
+    [Barcode] nvarchar(255) NULL,
+    [StatusID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+-- Other business classes whose names the area split does not catch: event scanning photos and
+-- their PDA queue, barcode scan files, quote lines, fleet fuel and tracking, trip plans and work
+-- diaries with their pre-trip questions, delivery cycles, DG matrix, address mappings; cycle counts,
+-- stocktakes, departments, kit products, forecast offsets; cost centres, standing journals and FCM
+-- registers.
+CREATE TABLE [EventScanningPhotos] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PDAUID] nvarchar(100) NULL,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [CNItemLineID] bigint NOT NULL DEFAULT 0,
+    [Barcode] nvarchar(255) NULL,
+    [ScanActionID] int NOT NULL DEFAULT 0,
+    [FileName] nvarchar(255) NULL,
+    [Latitude] float NOT NULL DEFAULT 0,
+    [Longitude] float NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PDA_EventScanningPhotoQueue] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PDAUID] nvarchar(100) NULL,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [CNItemLineID] bigint NOT NULL DEFAULT 0,
+    [Barcode] nvarchar(255) NULL,
+    [ScanActionID] int NOT NULL DEFAULT 0,
+    [FileName] nvarchar(255) NULL,
+    [FileContent] varbinary(max) NULL,
+    [Latitude] float NOT NULL DEFAULT 0,
+    [Longitude] float NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_CNBarcodeScanFile] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [FileName] nvarchar(255) NULL,
+    [LocationRefTypeID] bigint NOT NULL DEFAULT 0,
+    [LocationRefID] bigint NOT NULL DEFAULT 0,
+    [DateCreated] datetime NULL
+)
+GO
+
+CREATE TABLE [TMS_CNBarcodeScanFileLines] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CNBarcodeScanFileID] bigint NOT NULL DEFAULT 0,
+    [TrackingID] bigint NOT NULL DEFAULT 0,
+    [Barcode] nvarchar(255) NULL,
+    [CNItemDetailID] bigint NOT NULL DEFAULT 0,
+    [Scanned] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_CNQuoteLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [LineNumber] int NOT NULL DEFAULT 0,
+    [Reference] nvarchar(255) NULL,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NULL,
+    [CommodityID] bigint NOT NULL DEFAULT 0,
+    [Items] float NOT NULL DEFAULT 0,
+    [Pallets] float NOT NULL DEFAULT 0,
+    [PalletTypeID] bigint NOT NULL DEFAULT 0,
+    [PalletSpaces] float NOT NULL DEFAULT 0,
+    [Weight] float NOT NULL DEFAULT 0,
+    [Width] float NOT NULL DEFAULT 0,
+    [Length] float NOT NULL DEFAULT 0,
+    [Height] float NOT NULL DEFAULT 0,
+    [Cubic] float NOT NULL DEFAULT 0,
+    [StartAmount] float NOT NULL DEFAULT 0,
+    [EndAmount] float NOT NULL DEFAULT 0,
+    [NetAmount] float NOT NULL DEFAULT 0,
+    [Density] float NOT NULL DEFAULT 0,
+    [ChargeQuantity] float NOT NULL DEFAULT 0,
+    [ChargingMethodID] bigint NOT NULL DEFAULT 0,
+    [ChargeRate] float NOT NULL DEFAULT 0,
+    [ChargeFixedAmt] float NOT NULL DEFAULT 0,
+    [MinChargeAmt] float NOT NULL DEFAULT 0,
+    [TaxID] bigint NOT NULL DEFAULT 0,
+    [LineTax] float NOT NULL DEFAULT 0,
+    [LineTotal] float NOT NULL DEFAULT 0,
+    [Comment] nvarchar(255) NULL,
+    [QtItems] float NOT NULL DEFAULT 0,
+    [QtPallets] float NOT NULL DEFAULT 0,
+    [QtPalletTypeID] bigint NOT NULL DEFAULT 0,
+    [QtPalletSpaces] float NOT NULL DEFAULT 0,
+    [QtWeight] float NOT NULL DEFAULT 0,
+    [QtWidth] float NOT NULL DEFAULT 0,
+    [QtLength] float NOT NULL DEFAULT 0,
+    [QtHeight] float NOT NULL DEFAULT 0,
+    [QtCubic] float NOT NULL DEFAULT 0,
+    [QtDensity] float NOT NULL DEFAULT 0,
+    [FreightTypeID] bigint NOT NULL DEFAULT 0,
+    [DGFreightFlag] int NOT NULL DEFAULT 0,
+    [DGClassID] bigint NOT NULL DEFAULT 0,
+    [DGSubClassID] bigint NOT NULL DEFAULT 0,
+    [DGUNIDNumber] nvarchar(255) NULL,
+    [DGShippingDesc] nvarchar(255) NULL,
+    [DGPackGroupID] bigint NOT NULL DEFAULT 0,
+    [DGPackTypeDesc] nvarchar(255) NULL,
+    [DGNumberOfPacks] int NOT NULL DEFAULT 0,
+    [DGQty] float NOT NULL DEFAULT 0,
+    [DG_UOMID] bigint NOT NULL DEFAULT 0,
+    [DGWeightValue] float NOT NULL DEFAULT 0,
+    [DGWeightType] int NOT NULL DEFAULT 0,
+    [CommodityDetailDesc] nvarchar(255) NULL,
+    [CalcDescription] nvarchar(255) NULL,
+    [PricedOK] int NOT NULL DEFAULT 0,
+    [CubicWeight] float NOT NULL DEFAULT 0,
+    [ManualPrice] float NOT NULL DEFAULT 0,
+    [UseManualPrice] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_FuelTransaction] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TypeID] bigint NOT NULL DEFAULT 0,
+    [TransNumber] nvarchar(255) NULL,
+    [TransDate] datetime NULL,
+    [PaymentTypeID] bigint NOT NULL DEFAULT 0,
+    [AccountCardID] bigint NOT NULL DEFAULT 0,
+    [LocationID] bigint NOT NULL DEFAULT 0,
+    [LocationDesc] nvarchar(255) NULL,
+    [DepotID] bigint NOT NULL DEFAULT 0,
+    [DriverID] bigint NOT NULL DEFAULT 0,
+    [FleetID] bigint NOT NULL DEFAULT 0,
+    [ManifestJobType] int NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [IndicatedOdomKms] int NOT NULL DEFAULT 0,
+    [ActualOdomKms] int NOT NULL DEFAULT 0,
+    [DistanceTravelled] int NOT NULL DEFAULT 0,
+    [FuelTypeID] bigint NOT NULL DEFAULT 0,
+    [Litres] float NOT NULL DEFAULT 0,
+    [Price] float NOT NULL DEFAULT 0,
+    [Discount] float NOT NULL DEFAULT 0,
+    [Rebate] float NOT NULL DEFAULT 0,
+    [TransFee] float NOT NULL DEFAULT 0,
+    [TotalPrice] float NOT NULL DEFAULT 0,
+    [RefNumber] nvarchar(255) NULL,
+    [Validated] int NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [Comment] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [TMS_FleetTracking] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [FleetID] bigint NOT NULL DEFAULT 0,
+    [DepotID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [ArrivedDate] datetime NULL,
+    [SenderReceiverID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [TransportPackageID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_TripPlan] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TripPlanNo] nvarchar(255) NULL,
+    [FromManifestID] bigint NOT NULL DEFAULT 0,
+    [ToManifestID] bigint NOT NULL DEFAULT 0,
+    [FromDepotID] bigint NOT NULL DEFAULT 0,
+    [ToDepotID] bigint NOT NULL DEFAULT 0,
+    [FleetID] bigint NOT NULL DEFAULT 0,
+    [DriverID] bigint NOT NULL DEFAULT 0,
+    [CasualName] nvarchar(255) NULL,
+    [CasualApprovedFlag] int NOT NULL DEFAULT 0,
+    [RouteCodeID] bigint NOT NULL DEFAULT 0,
+    [TotalKM] bigint NOT NULL DEFAULT 0,
+    [EstDrivingTime] float NOT NULL DEFAULT 0,
+    [EstOtherTime] float NOT NULL DEFAULT 0,
+    [EstTotalTripTime] float NOT NULL DEFAULT 0,
+    [UseBFMFlag] int NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [TimeZoneID] bigint NOT NULL DEFAULT 0,
+    [EstStartDateTime] datetime NULL,
+    [EstFinishDateTime] datetime NULL,
+    [PrintedFlag] int NOT NULL DEFAULT 0,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [QuestionSetID] bigint NOT NULL DEFAULT 0,
+    [PlanBreachFlag] int NOT NULL DEFAULT 0,
+    [PlanCompBreachFlag] int NOT NULL DEFAULT 0,
+    [ActualBreachFlag] int NOT NULL DEFAULT 0,
+    [ActualCompBreachFlag] int NOT NULL DEFAULT 0,
+    [FleetSleeperFlag] int NOT NULL DEFAULT 0,
+    [MedLicenceOverrideFlag] int NOT NULL DEFAULT 0,
+    [OverrideUserID] bigint NOT NULL DEFAULT 0,
+    [FleetRego] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [TMS_TripPlanEstLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [LineTime] datetime NULL,
+    [BreakTypeID] bigint NOT NULL DEFAULT 0,
+    [BreakLength] float NOT NULL DEFAULT 0,
+    [CompliesFlag] int NOT NULL DEFAULT 0,
+    [CompCompliesFlag] int NOT NULL DEFAULT 0,
+    [Location] nvarchar(255) NULL,
+    [ReasonID] bigint NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [TripPlanID] bigint NOT NULL DEFAULT 0,
+    [RuleID] bigint NOT NULL DEFAULT 0,
+    [BreachTime] datetime NULL
+)
+GO
+
+CREATE TABLE [TMS_TripPlanActLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TripPlanID] bigint NOT NULL DEFAULT 0,
+    [LineTime] datetime NULL,
+    [BreakTypeID] bigint NOT NULL DEFAULT 0,
+    [BreakLength] float NOT NULL DEFAULT 0,
+    [Odometer] int NOT NULL DEFAULT 0,
+    [Location] nvarchar(255) NULL,
+    [CompliesFlag] int NOT NULL DEFAULT 0,
+    [CompCompliesFlag] int NOT NULL DEFAULT 0,
+    [ReasonID] bigint NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [RuleID] bigint NOT NULL DEFAULT 0,
+    [BreachTime] datetime NULL,
+    [PreTripAnswerID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ManualTripPlan] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TripPlanNo] nvarchar(255) NULL,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [RouteCodeID] bigint NOT NULL DEFAULT 0,
+    [FromDepotID] bigint NOT NULL DEFAULT 0,
+    [ToDepotID] bigint NOT NULL DEFAULT 0,
+    [FleetID] bigint NOT NULL DEFAULT 0,
+    [DriverID] bigint NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [TotalKm] decimal(18,6) NOT NULL DEFAULT 0,
+    [EstimatedDrivingTime] decimal(18,6) NOT NULL DEFAULT 0,
+    [EstimatedOtherTime] decimal(18,6) NOT NULL DEFAULT 0,
+    [EstimatedTotalTripTime] decimal(18,6) NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [TimeZoneID] bigint NOT NULL DEFAULT 0,
+    [EstimatedStartDateTime] datetime NULL,
+    [EstimatedFinishDateTime] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [LastUpdatedByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [TMS_ManualTripPlanLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ManualTripPlanID] bigint NOT NULL DEFAULT 0,
+    [ActivityID] bigint NOT NULL DEFAULT 0,
+    [LocationStart] nvarchar(255) NULL,
+    [LocationEnd] nvarchar(255) NULL,
+    [Km] decimal(18,6) NOT NULL DEFAULT 0,
+    [TravelTime] decimal(18,6) NOT NULL DEFAULT 0,
+    [ActivityTime] decimal(18,6) NOT NULL DEFAULT 0,
+    [StartTime] datetime NULL,
+    [ArriveTime] datetime NULL,
+    [EndTime] datetime NULL,
+    [Notes] nvarchar(max) NULL,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [Position] bigint NOT NULL DEFAULT 0,
+    [TotalItems] bigint NOT NULL DEFAULT 0,
+    [DebtorName] nvarchar(255) NULL,
+    [CommodityCode] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [TMS_WorkDiaryLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [WorkDiaryID] bigint NOT NULL DEFAULT 0,
+    [LineTime] datetime NULL,
+    [Odometer] int NOT NULL DEFAULT 0,
+    [FleetID] bigint NOT NULL DEFAULT 0,
+    [TripPlanID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [Location] nvarchar(255) NULL,
+    [WorkingFlag] int NOT NULL DEFAULT 0,
+    [BreachFlag] int NOT NULL DEFAULT 0,
+    [CompBreachFlag] int NOT NULL DEFAULT 0,
+    [RuleID] bigint NOT NULL DEFAULT 0,
+    [ReasonID] bigint NOT NULL DEFAULT 0,
+    [PreTripAnswerID] bigint NOT NULL DEFAULT 0,
+    [RegistrationNo] nvarchar(255) NULL,
+    [NonCompReasonID] bigint NOT NULL DEFAULT 0,
+    [GPSWorkingFlag] int NOT NULL DEFAULT 0,
+    [GPSOdometer] int NOT NULL DEFAULT 0,
+    [GPSLocation] nvarchar(255) NULL,
+    [ManualEditFlag] int NOT NULL DEFAULT 0,
+    [GPSLineStartTime] datetime NULL,
+    [GPSLineEndTime] datetime NULL,
+    [GPSLineType] int NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [TMS_Question] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Question] nvarchar(255) NULL,
+    [ExpectedAnswer] nvarchar(255) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [IncorrectPrompt] nvarchar(255) NULL,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [LastUpdatedByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [AnswerRequiredFlag] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_QuestionSet] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(max) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [LastUpdatedByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [QuestionSetID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_QuestionSetLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [QuestionSetID] bigint NOT NULL DEFAULT 0,
+    [LineNo] int NOT NULL DEFAULT 0,
+    [QuestionID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_PreTripAnswer] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AnswerTime] datetime NULL,
+    [VehicleTypeID] bigint NOT NULL DEFAULT 0,
+    [QuestionSetID] bigint NOT NULL DEFAULT 0,
+    [SignatureImage] varbinary(max) NULL
+)
+GO
+
+CREATE TABLE [TMS_PreTripAnswerLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [LineNo] int NOT NULL DEFAULT 0,
+    [QuestionID] bigint NOT NULL DEFAULT 0,
+    [AnswerValue] int NOT NULL DEFAULT 0,
+    [GPSAnswerValue] int NOT NULL DEFAULT 0,
+    [PreTripAnswerID] bigint NOT NULL DEFAULT 0,
+    [ManualEditFlag] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_DelivCycleSetup] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StartDate] datetime NULL,
+    [NumCycleWeeks] int NOT NULL DEFAULT 0,
+    [Monday_Valid] int NOT NULL DEFAULT 0,
+    [Tuesday_Valid] int NOT NULL DEFAULT 0,
+    [Wednesday_Valid] int NOT NULL DEFAULT 0,
+    [Thursday_Valid] int NOT NULL DEFAULT 0,
+    [Friday_valid] int NOT NULL DEFAULT 0,
+    [Saturday_valid] int NOT NULL DEFAULT 0,
+    [Sunday_valid] int NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_DGMatrix] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DGUNIDNumber1] nvarchar(255) NULL,
+    [DGUNIDNumber2] nvarchar(255) NULL,
+    [DGClassID1] bigint NOT NULL DEFAULT 0,
+    [DGClassID2] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_SenderReceiverMapping] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SenderReceiverID] bigint NOT NULL DEFAULT 0,
+    [AddressCode] nvarchar(255) NULL,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [Description] nvarchar(max) NULL,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [WMS_CycleCountSetup] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [UngradedOnlyFlag] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_CycleCountDays] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [PrincipalID] bigint NOT NULL DEFAULT 0,
+    [MondayFlag] int NOT NULL DEFAULT 0,
+    [TuesdayFlag] int NOT NULL DEFAULT 0,
+    [WednesdayFlag] int NOT NULL DEFAULT 0,
+    [ThursdayFlag] int NOT NULL DEFAULT 0,
+    [FridayFlag] int NOT NULL DEFAULT 0,
+    [SaturdayFlag] int NOT NULL DEFAULT 0,
+    [SundayFlag] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_CycleCountCategory] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [MinCounts] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_CycleCountHeader] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CountDate] datetime NULL,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [PrincipalID] bigint NOT NULL DEFAULT 0,
+    [UngradedOnlyFlag] int NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [WMS_CycleCountLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PrincipalID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [CycleCountID] bigint NOT NULL DEFAULT 0,
+    [CycleCountHeaderID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [Stocktake] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [ProductGroupID] bigint NOT NULL DEFAULT 0,
+    [AreaID] bigint NOT NULL DEFAULT 0,
+    [BinLocationID_From] bigint NOT NULL DEFAULT 0,
+    [BinLocationID_To] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [PrincipalID] bigint NOT NULL DEFAULT 0,
+    [ReportGroupID] bigint NOT NULL DEFAULT 0,
+    [StocktakeStatusID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(max) NULL,
+    [Printed] int NOT NULL DEFAULT 0,
+    [CreatedBy] bigint NOT NULL DEFAULT 0,
+    [SnapshotNo] nvarchar(255) NULL,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [CustomerID] bigint NOT NULL DEFAULT 0,
+    [OnlyOwnStock] int NOT NULL DEFAULT 0,
+    [NoTransUntilDate] datetime NULL,
+    [EndOfMonthFlag] int NOT NULL DEFAULT 0,
+    [ExcludeAlreadyCounted] int NOT NULL DEFAULT 0,
+    [AisleFrom] int NOT NULL DEFAULT 0,
+    [AisleTo] int NOT NULL DEFAULT 0,
+    [ExcludeFinishedStock] int NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [CycleCountID] bigint NOT NULL DEFAULT 0,
+    [GradedStockCountEnum] int NOT NULL DEFAULT 0,
+    [IsFullWarehouseStocktake] int NOT NULL DEFAULT 0,
+    [IsFullWarehouseByPrincipal] int NOT NULL DEFAULT 0,
+    [GradeID] bigint NOT NULL DEFAULT 0,
+    [ZeroStockFlag] int NOT NULL DEFAULT 0,
+    [ZeroStockSinceDate] datetime NULL,
+    [AccessRatingID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StocktakeCycleCountSummary] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StocktakeID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [PrincipalID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_Department] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(max) NULL,
+    [ParentDepartmentID] bigint NOT NULL DEFAULT 0,
+    [CanContainProductFlag] int NOT NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [ProdKitProd] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [KitProductID] bigint NOT NULL DEFAULT 0,
+    [KitQuantity] float NOT NULL DEFAULT 0,
+    [Sequence] nvarchar(255) NULL,
+    [KitProductGroupID] bigint NOT NULL DEFAULT 0,
+    [ShowOnReceipt] int NOT NULL DEFAULT 0,
+    [ExcludeFromSalesStats] int NOT NULL DEFAULT 0,
+    [Mandatory] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SalesForecastOffset] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PeriodID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [ForecastOffsetQty] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_GL_CostCentre] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(50) NULL,
+    [Description] nvarchar(255) NULL,
+    [RequiresApproval] int NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [FMS_GL_CostCentre_ML] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [GL_CostCentreID] bigint NOT NULL DEFAULT 0,
+    [LanguageID] bigint NOT NULL DEFAULT 0,
+    [Code] nvarchar(50) NULL,
+    [Description] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [FMS_StandingJNLHeader] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Active] int NOT NULL DEFAULT 1,
+    [Amount] float NOT NULL DEFAULT 0,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [JournalDescription] nvarchar(max) NULL,
+    [JournalTypeID] bigint NOT NULL DEFAULT 0,
+    [LastUpDated] datetime NULL,
+    [LastUsedDate] datetime NULL,
+    [StandingJNLCode] nvarchar(255) NULL,
+    [UpdatedByID] bigint NOT NULL DEFAULT 0,
+    [JournalDate] datetime NULL,
+    [PostedDate] datetime NULL
+)
+GO
+
+CREATE TABLE [FMS_StandingJNLDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Amount] float NOT NULL DEFAULT 0,
+    [CurrencyID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(max) NULL,
+    [ExchangeRate] decimal(18,6) NOT NULL DEFAULT 0,
+    [GL_AccountID] bigint NOT NULL DEFAULT 0,
+    [GL_LocationID] bigint NOT NULL DEFAULT 0,
+    [JournalHeaderID] bigint NOT NULL DEFAULT 0,
+    [JournalLineNo] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FCMRegisterHeader] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [RegisterNo] nvarchar(255) NULL,
+    [DateFrom] datetime NULL,
+    [DateTo] datetime NULL,
+    [TotalAmount] float NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [CreatedBy] bigint NOT NULL DEFAULT 0,
+    [CreatedDate] datetime NULL,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [FCM_FILE] nvarchar(255) NULL,
+    [FCM_Filename] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [FCMRegisterDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [FCMRegisterHeaderID] bigint NOT NULL DEFAULT 0,
+    [InvoiceID] bigint NOT NULL DEFAULT 0
+)
+GO
+
 -- Document templates: letters e-mailed to a debtor (clsDocumentTemplate, clsEmail_DocumentTemplate)
 CREATE TABLE [DocumentTemplate] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
