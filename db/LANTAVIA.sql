@@ -67,6 +67,9 @@ CREATE TABLE [Param] (
     [TextField10] nvarchar(255) NULL, [TextField11] nvarchar(255) NULL, [TextField12] nvarchar(255) NULL,
     [TextField13] nvarchar(255) NULL, [TextField14] nvarchar(255) NULL, [TextField15] nvarchar(255) NULL,
     [TextField21] nvarchar(255) NULL,
+    [RowBackColour] nvarchar(50) NULL,
+    [GUID] uniqueidentifier NULL,
+    [UpdateDateTimeOffset] datetimeoffset NULL,
     [DateField1] datetime NULL, [DateField2] datetime NULL, [DateField3] datetime NULL,
     [DateField4] datetime NULL, [DateField5] datetime NULL,
     [Active] int NOT NULL DEFAULT 1,
@@ -897,6 +900,7 @@ CREATE TABLE [MFG_WorkCentre] (
     [DirectHour] decimal(18,6) NOT NULL DEFAULT 0,
     [OverheadPerc] decimal(18,6) NOT NULL DEFAULT 0,
     [Offsite] int NOT NULL DEFAULT 0,
+    [ReportSequence] int NOT NULL DEFAULT 0,
     [IsAutoComplete] int NOT NULL DEFAULT 0,
     [Active] int NOT NULL DEFAULT 1
 )
@@ -1916,6 +1920,7 @@ GO
 CREATE TABLE [FMS_Account] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AccountNo] nvarchar(255) NULL,
+    [RequiresApproval] int NOT NULL DEFAULT 0,
     [AccountName] nvarchar(255) NULL
 )
 GO
@@ -2374,6 +2379,7 @@ CREATE TABLE [VALLATRO_ProcedureFinProduct] (
     [ProcedureID] bigint NOT NULL DEFAULT 0,
     [ProductID] bigint NOT NULL DEFAULT 0,
     [UnitsPerHour] decimal(18,6) NOT NULL DEFAULT 0,
+    [UnitsPerShift] decimal(18,6) NOT NULL DEFAULT 0,
     [NumberOfPersons] decimal(18,6) NOT NULL DEFAULT 0,
     [OverheadHours] decimal(18,6) NOT NULL DEFAULT 0,
     [LabourHours] decimal(18,6) NOT NULL DEFAULT 0
