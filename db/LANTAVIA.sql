@@ -1248,6 +1248,22 @@ CREATE TABLE [TMS_VehicleType] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Code] nvarchar(255) NULL,
     [Description] nvarchar(255) NULL,
+    [Tyres] int NOT NULL DEFAULT 0,
+    [Spares] int NOT NULL DEFAULT 0,
+    [KGCapacity] float NOT NULL DEFAULT 0,
+    [CubicCapacity] float NOT NULL DEFAULT 0,
+    [ContainerCapacity] float NOT NULL DEFAULT 0,
+    [PreTripQuestionSetID] bigint NOT NULL DEFAULT 0,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [AverageDistance] float NOT NULL DEFAULT 0,
+    [CasualFlag] int NOT NULL DEFAULT 0,
+    [CategoryID] bigint NOT NULL DEFAULT 0,
+    [ManifestStartQuSetID] bigint NOT NULL DEFAULT 0,
+    [ManifestCompleteQuSetID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
     [PrimeMoverFlag] int NOT NULL DEFAULT 0
 )
 GO
@@ -3229,6 +3245,8 @@ CREATE TABLE [TMS_Consignment] (
     [PickupAttempts] int NOT NULL DEFAULT 0,
     [PODImageFilename] nvarchar(255) NOT NULL DEFAULT '',
     [LabelPrintCount] int NOT NULL DEFAULT 0,
+    [PickupReportedFlag] int NOT NULL DEFAULT 0,
+    [DeliveryReportedFlag] int NOT NULL DEFAULT 0,
     [DestinationDeliveredDate] datetime NULL
 )
 GO
@@ -3437,6 +3455,7 @@ CREATE TABLE [TMS_ConsignmentPlanning] (
     [OutActualFlag] int NOT NULL DEFAULT 0,
     [LastMovementDate] datetime NULL,
     [InProposedFlag] int NOT NULL DEFAULT 0,
+    [RemovedFromActiveManifestFlag] int NOT NULL DEFAULT 0,
     [ActualArrivalTime] datetime NULL
 )
 GO
@@ -3504,6 +3523,12 @@ GO
 CREATE TABLE [TMS_ManifestFleet] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [FleetID] bigint NOT NULL DEFAULT 0,
+    [Weight] decimal(18,6) NOT NULL DEFAULT 0,
+    [Cubic] decimal(18,6) NOT NULL DEFAULT 0,
+    [Items] decimal(18,6) NOT NULL DEFAULT 0,
+    [Pallets] decimal(18,6) NOT NULL DEFAULT 0,
+    [PalletSpaces] decimal(18,6) NOT NULL DEFAULT 0,
+    [Consignments] int NOT NULL DEFAULT 0,
     [ManifestID] bigint NOT NULL DEFAULT 0
 )
 GO
@@ -3596,6 +3621,8 @@ CREATE TABLE [TMS_Manifest] (
     [LastActivity] datetime NULL,
     [PDAUserCount] int NOT NULL DEFAULT 0,
     [UserDef1] nvarchar(255) NOT NULL DEFAULT '',
+    [TotalRevenueUpdated] datetime NULL,
+    [PickListPrintCount] int NOT NULL DEFAULT 0,
     [UserDef2] nvarchar(255) NOT NULL DEFAULT ''
 )
 GO
@@ -3758,13 +3785,15 @@ GO
 
 CREATE TABLE [TMS_ConsignmentPallet] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [PODID] bigint NOT NULL DEFAULT 0,
     [ConsignmentID] bigint NOT NULL DEFAULT 0,
     [PalletCompanyID] bigint NOT NULL DEFAULT 0,
     [QtyIn] decimal(18,6) NOT NULL DEFAULT 0,
     [QtyOut] decimal(18,6) NOT NULL DEFAULT 0,
     [PalletTransferNo] nvarchar(255) NOT NULL DEFAULT '',
-    [QtyExchange] decimal(18,6) NOT NULL DEFAULT 0
+    [QtyExchange] decimal(18,6) NOT NULL DEFAULT 0,
+    [IsManuallyCompleted] int NOT NULL DEFAULT 0,
+    [PODID] bigint NOT NULL DEFAULT 0,
+    [IsOnPOD] int NOT NULL DEFAULT 0
 )
 GO
 
@@ -3856,6 +3885,1988 @@ CREATE TABLE [AreaToAreaCustomer] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AreaToAreaID] bigint NOT NULL DEFAULT 0,
     [DebtorID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+-- Transport: the PDA queues (deliveries, pickups, manifests, pallets, photos, locations), POD and POP,
+-- delivery runs, transport packages, consignment and manifest templates, GPS, driver and
+-- subcontractor pay, pre-delivery confirmations, odometers, post codes and areas.
+CREATE TABLE [BarcodeScanLog] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Barcode] nvarchar(255) NOT NULL DEFAULT '',
+    [ScanDate] datetime NULL,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [DepotID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [ScanActionID] bigint NOT NULL DEFAULT 0,
+    [ManifestQueueID] bigint NOT NULL DEFAULT 0,
+    [DepotDockLocationID] bigint NOT NULL DEFAULT 0,
+    [ScanQuantity] decimal(18,6) NOT NULL DEFAULT 0,
+    [CNItemLineID] bigint NOT NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [IsDraft] int NOT NULL DEFAULT 0,
+    [TransportPackageID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ReceiverAreaID] bigint NOT NULL DEFAULT 0,
+    [ReceiverDepotID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ConsignmentInvoiceDocument] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [Reference] nvarchar(255) NOT NULL DEFAULT '',
+    [Filename] nvarchar(255) NOT NULL DEFAULT '',
+    [FolderName] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [ConsignmentScanFile] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Filename] nvarchar(255) NOT NULL DEFAULT '',
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [DebtorCommsDetails] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AttachFileFormatTypeID] bigint NOT NULL DEFAULT 0,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [DeliveryMethodID] bigint NOT NULL DEFAULT 0,
+    [EmailTypeID] bigint NOT NULL DEFAULT 0,
+    [ExportMailingTypeID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [DeliveryChargeAccount] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ReferenceID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [DeliveryRun] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DepotID] bigint NOT NULL DEFAULT 0,
+    [Code] nvarchar(255) NOT NULL DEFAULT '',
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [Active] int NOT NULL DEFAULT 1,
+    [Notes] nvarchar(max) NOT NULL DEFAULT '',
+    [LastUpdated] datetime NULL,
+    [DoNotScheduleFlag] int NOT NULL DEFAULT 0,
+    [SubcontractorID] bigint NOT NULL DEFAULT 0,
+    [AutoManifestTimeFrom] datetime NULL,
+    [AutoManifestTimeTo] datetime NULL,
+    [CutOffTime] datetime NULL,
+    [NextDayCutOffFlag] int NOT NULL DEFAULT 0,
+    [BusinessDaysInAdvance] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [DeliveryRun_ML] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NOT NULL DEFAULT '',
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [DeliveryRunID] bigint NOT NULL DEFAULT 0,
+    [LanguageID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [DeliveryRunArea] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DeliveryRunID] bigint NOT NULL DEFAULT 0,
+    [PickupDeliveryAreaID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [DeliveryRunDay] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DeliveryRunID] bigint NOT NULL DEFAULT 0,
+    [OffsetDays] int NOT NULL DEFAULT 0,
+    [StartTime] datetime NULL
+)
+GO
+
+CREATE TABLE [DeliveryRunPostCode] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DeliveryRunID] bigint NOT NULL DEFAULT 0,
+    [PostCode] nvarchar(255) NOT NULL DEFAULT '',
+    [Suburb] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [DirectoryConfig] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DirectoryTypeID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [DirectoryPath] nvarchar(max) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [MeterReading] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ReferenceTypeID] bigint NOT NULL DEFAULT 0,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [ReferenceLineID] bigint NOT NULL DEFAULT 0,
+    [LineNumber] int NOT NULL DEFAULT 0,
+    [Code] nvarchar(255) NOT NULL DEFAULT '',
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [Value] nvarchar(255) NOT NULL DEFAULT '',
+    [RecordingTypeID] bigint NOT NULL DEFAULT 0,
+    [Latitude] float NOT NULL DEFAULT 0,
+    [Longitude] float NOT NULL DEFAULT 0,
+    [CreatedDateTime] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [ValueEnteredDateTime] datetime NULL,
+    [ValueEnteredByID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PDA_ConsignmentPalletQueue] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PDAUID] nvarchar(255) NOT NULL DEFAULT '',
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [PalletCompanyID] bigint NOT NULL DEFAULT 0,
+    [QtyIn] decimal(18,6) NOT NULL DEFAULT 0,
+    [QtyOut] decimal(18,6) NOT NULL DEFAULT 0,
+    [PalletTransferNo] nvarchar(255) NOT NULL DEFAULT '',
+    [QtyExchange] decimal(18,6) NOT NULL DEFAULT 0,
+    [IsManuallyCompleted] int NOT NULL DEFAULT 0,
+    [PODID] bigint NOT NULL DEFAULT 0,
+    [IsOnPOD] int NOT NULL DEFAULT 0,
+    [LastUserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PDA_ConsignmentPhotoQueue] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PDAUID] nvarchar(255) NOT NULL DEFAULT '',
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [TransportPackageID] bigint NOT NULL DEFAULT 0,
+    [EventTypeID] int NOT NULL DEFAULT 0,
+    [FileName] nvarchar(255) NOT NULL DEFAULT '',
+    [FileContent] varbinary(max) NULL,
+    [Latitude] float NOT NULL DEFAULT 0,
+    [Longitude] float NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PDA_DriverExtraCharges] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PDAUID] nvarchar(255) NOT NULL DEFAULT '',
+    [POPID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [ChargeID] bigint NOT NULL DEFAULT 0,
+    [ChargeQuantity] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargeAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargeNotes] nvarchar(max) NOT NULL DEFAULT '',
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [DriverID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PDA_LocationLog] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DeviceID] nvarchar(255) NOT NULL DEFAULT '',
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [Timestamp] datetime NULL,
+    [Latitude] float NOT NULL DEFAULT 0,
+    [Longitude] float NOT NULL DEFAULT 0,
+    [Speed] float NOT NULL DEFAULT 0,
+    [Course] float NOT NULL DEFAULT 0,
+    [Altitude] float NOT NULL DEFAULT 0,
+    [Accuracy] float NOT NULL DEFAULT 0,
+    [ServerDatetime] datetime NULL,
+    [MachineName] nvarchar(255) NOT NULL DEFAULT '',
+    [LocationEventID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PDA_ManifestQueue] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [TransportPackageID] bigint NOT NULL DEFAULT 0,
+    [UpdateType] int NOT NULL DEFAULT 0,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [WhenQueued] datetime NULL,
+    [Processed] int NOT NULL DEFAULT 0,
+    [LastError] nvarchar(max) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [PDA_Pickups] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [Notified] bit NOT NULL DEFAULT 0,
+    [Pickedup] bit NOT NULL DEFAULT 0,
+    [NotPickedUp] bit NOT NULL DEFAULT 0,
+    [TailLiftOnPickupFlag] int NOT NULL DEFAULT 0,
+    [SideLoaderOnPickupFlag] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PDA_UpdateQueue] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PDAUID] nvarchar(255) NOT NULL DEFAULT '',
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [DriverID] bigint NOT NULL DEFAULT 0,
+    [DateSigned] datetime NULL,
+    [Arrived] datetime NULL,
+    [ReceivedBy] nvarchar(255) NOT NULL DEFAULT '',
+    [ConditionID] bigint NOT NULL DEFAULT 0,
+    [ConditionNote] nvarchar(max) NOT NULL DEFAULT '',
+    [PODReasonID] bigint NOT NULL DEFAULT 0,
+    [Latitude] float NOT NULL DEFAULT 0,
+    [Longitude] float NOT NULL DEFAULT 0,
+    [SignatureImage] varbinary(max) NULL,
+    [IsAdditionalPOD] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PDA_UpdateQueueItems] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PDAUID] nvarchar(255) NOT NULL DEFAULT '',
+    [Barcode] nvarchar(255) NOT NULL DEFAULT '',
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [RemoveFromManifest] bit NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [CNItemLineID] bigint NOT NULL DEFAULT 0,
+    [NotDeliveredReasonID] bigint NOT NULL DEFAULT 0,
+    [NotDeliveredReasonNote] nvarchar(max) NOT NULL DEFAULT '',
+    [TransportPackageID] bigint NOT NULL DEFAULT 0,
+    [TailLiftOnDeliveryFlag] int NOT NULL DEFAULT 0,
+    [SideLoaderOnDeliveryFlag] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PickupDeliveryAreaDepot] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DepotID] bigint NOT NULL DEFAULT 0,
+    [PickupDeliveryAreaID] bigint NOT NULL DEFAULT 0,
+    [IsDefault] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [Postcode] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Postcode] nvarchar(255) NOT NULL DEFAULT '',
+    [Suburb] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [PostCodeToDeliveryArea] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Suburb] nvarchar(255) NOT NULL DEFAULT '',
+    [PostCode] nvarchar(255) NOT NULL DEFAULT '',
+    [PickupDeliveryAreaID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [DateCreated] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [DateUpdated] datetime NULL,
+    [UpdatedByID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PostCodeToDeliveryAreaCustomer] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PostCodeToDeliveryAreaID] bigint NOT NULL DEFAULT 0,
+    [CustomerGroupID] bigint NOT NULL DEFAULT 0,
+    [CustomerID] bigint NOT NULL DEFAULT 0,
+    [PickupDeliveryAreaID] bigint NOT NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [DateUpdated] datetime NULL,
+    [UpdatedByID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [RouteLines] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [RouteHeaderID] bigint NOT NULL DEFAULT 0,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [RefType] int NOT NULL DEFAULT 0,
+    [Distance] decimal(18,6) NOT NULL DEFAULT 0,
+    [Sequence] int NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [ServerConsignmentDimensions] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentLineID] bigint NOT NULL DEFAULT 0,
+    [Items] decimal(18,6) NOT NULL DEFAULT 0,
+    [Pallets] decimal(18,6) NOT NULL DEFAULT 0,
+    [Weight] decimal(18,6) NOT NULL DEFAULT 0,
+    [Width] decimal(18,6) NOT NULL DEFAULT 0,
+    [Length] decimal(18,6) NOT NULL DEFAULT 0,
+    [Cubic] decimal(18,6) NOT NULL DEFAULT 0,
+    [Height] decimal(18,6) NOT NULL DEFAULT 0,
+    [PrintLabelsFlag] int NOT NULL DEFAULT 0,
+    [CNItemLineID] int NOT NULL DEFAULT 0,
+    [ServerQueueID] int NOT NULL DEFAULT 0,
+    [IsDeletionFlag] int NOT NULL DEFAULT 0,
+    [LineReference] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [ServerConsignmentNewLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [LineNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ServerConsignmentLineID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [Reference] nvarchar(255) NOT NULL DEFAULT '',
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [CommodityID] bigint NOT NULL DEFAULT 0,
+    [FreightTypeID] bigint NOT NULL DEFAULT 0,
+    [ProdAltUOMID] bigint NOT NULL DEFAULT 0,
+    [UOMID] bigint NOT NULL DEFAULT 0,
+    [ServerQueueID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SubcontractorPaymentDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SubcontractorPaymentHeaderID] bigint NOT NULL DEFAULT 0,
+    [WorkingDate] datetime NULL,
+    [WorkingHours] float NOT NULL DEFAULT 0,
+    [HourlyRate] decimal(18,6) NOT NULL DEFAULT 0,
+    [TypeID] bigint NOT NULL DEFAULT 0,
+    [LineNotes] nvarchar(max) NOT NULL DEFAULT '',
+    [LineTotalCost] nvarchar(255) NOT NULL DEFAULT '',
+    [Override] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SubcontractorPaymentHeader] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PaymentNo] nvarchar(255) NOT NULL DEFAULT '',
+    [PaymentDate] datetime NULL,
+    [SubcontractorID] bigint NOT NULL DEFAULT 0,
+    [HourlyRate] decimal(18,6) NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NOT NULL DEFAULT '',
+    [TotalDeliveryHours] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalPickupHours] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalDeliveryCost] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalPickupCost] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalAmount] float NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [GLLocationID] bigint NOT NULL DEFAULT 0,
+    [CreatedBy] bigint NOT NULL DEFAULT 0,
+    [LastUpdatedBy] bigint NOT NULL DEFAULT 0,
+    [NetAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalTax] decimal(18,6) NOT NULL DEFAULT 0,
+    [CreatedDate] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [Printed] int NOT NULL DEFAULT 0,
+    [InvoiceID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_CNPreDelivery] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConfirmationResultID] bigint NOT NULL DEFAULT 0,
+    [SenderReceiverID] bigint NOT NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [UpdatedByID] bigint NOT NULL DEFAULT 0,
+    [BookedWith] nvarchar(255) NOT NULL DEFAULT '',
+    [BookinDate] datetime NULL
+)
+GO
+
+CREATE TABLE [TMS_CNPreDeliveryLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [CNPreDeliveryID] bigint NOT NULL DEFAULT 0,
+    [ConfirmedDeliveryDate] datetime NULL,
+    [Notes] nvarchar(max) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [TMS_CNQuote] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Consignment_Number] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [TMS_CNQuoteExtraCharge] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ChargeID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [Priority] int NOT NULL DEFAULT 0,
+    [Quantity] float NOT NULL DEFAULT 0,
+    [FixedAmount] float NOT NULL DEFAULT 0,
+    [Rate] float NOT NULL DEFAULT 0,
+    [TaxAmount] float NOT NULL DEFAULT 0,
+    [TaxID] bigint NOT NULL DEFAULT 0,
+    [Total] float NOT NULL DEFAULT 0,
+    [Comment] nvarchar(max) NOT NULL DEFAULT '',
+    [Override] int NOT NULL DEFAULT 0,
+    [GLAccountID] bigint NOT NULL DEFAULT 0,
+    [AutoPopulated] int NOT NULL DEFAULT 0,
+    [AutoPopulatedByContext] int NOT NULL DEFAULT 0,
+    [AutoPopulatedLinkID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_CommodityDebtor] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CommodityID] bigint NOT NULL DEFAULT 0,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [BlockUse] int NOT NULL DEFAULT 0,
+    [AllowUse] int NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentBCTI] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [BCTI_ProposedAmt] float NOT NULL DEFAULT 0,
+    [BCTI_PaymentAmt] float NOT NULL DEFAULT 0,
+    [BCTI_InvoiceDate] datetime NULL,
+    [BCTI_FileDate] datetime NULL,
+    [BCTI_Reference] nvarchar(255) NOT NULL DEFAULT '',
+    [BCTI_InvoiceNo] nvarchar(255) NOT NULL DEFAULT '',
+    [ConsignCreditID] bigint NOT NULL DEFAULT 0,
+    [Reconciled] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentBookingReference] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [BookingReference] nvarchar(255) NOT NULL DEFAULT '',
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentBookingReferences] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [BookingReference] nvarchar(255) NOT NULL DEFAULT '',
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentChangeLog] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [DateUpdated] datetime NULL,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [ReasonID] bigint NOT NULL DEFAULT 0,
+    [DateSent] datetime NULL,
+    [NotSent] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentStatusID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentCostUpload] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Charges] float NOT NULL DEFAULT 0,
+    [UploadDateTime] datetime NULL,
+    [InvoiceNo] nvarchar(255) NOT NULL DEFAULT '',
+    [ConsignmentNo] nvarchar(255) NOT NULL DEFAULT '',
+    [Reversed] int NOT NULL DEFAULT 0,
+    [SubcontractorCode] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentExternalTracking] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [Barcode] nvarchar(255) NOT NULL DEFAULT '',
+    [Status] nvarchar(255) NOT NULL DEFAULT '',
+    [MilestoneDate] datetime NULL,
+    [ETA] datetime NULL
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentNumber] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [SenderReceiverID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [CreatedDate] datetime NULL,
+    [CreatedBy] bigint NOT NULL DEFAULT 0,
+    [StatusChangedBy] bigint NOT NULL DEFAULT 0,
+    [WrittenBy] bigint NOT NULL DEFAULT 0,
+    [WrittenTxnDate] datetime NULL
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentPhotos] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PDAUID] nvarchar(255) NOT NULL DEFAULT '',
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [EventTypeID] int NOT NULL DEFAULT 0,
+    [FileName] nvarchar(255) NOT NULL DEFAULT '',
+    [Latitude] float NOT NULL DEFAULT 0,
+    [Longitude] float NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentTemplate] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NOT NULL DEFAULT '',
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [Pickup_Monday] int NOT NULL DEFAULT 0,
+    [Pickup_Tuesday] int NOT NULL DEFAULT 0,
+    [Pickup_Wednesday] int NOT NULL DEFAULT 0,
+    [Pickup_Thursday] int NOT NULL DEFAULT 0,
+    [Pickup_Friday] int NOT NULL DEFAULT 0,
+    [Pickup_Saturday] int NOT NULL DEFAULT 0,
+    [Pickup_Sunday] int NOT NULL DEFAULT 0,
+    [AutoCreate] int NOT NULL DEFAULT 0,
+    [AutoCreate_StartDate] datetime NULL,
+    [AutoCreate_EndDate] datetime NULL,
+    [AutoCreate_DaysPriorToPickup] int NOT NULL DEFAULT 0,
+    [Consignment_Number] nvarchar(255) NOT NULL DEFAULT '',
+    [Consignment_Reference] nvarchar(255) NOT NULL DEFAULT '',
+    [Consignment_Date] datetime NULL,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [CustomerReference] nvarchar(255) NOT NULL DEFAULT '',
+    [SenderID] bigint NOT NULL DEFAULT 0,
+    [SenderManAddress] int NOT NULL DEFAULT 0,
+    [SenderAddressID] bigint NOT NULL DEFAULT 0,
+    [SenderName] nvarchar(255) NOT NULL DEFAULT '',
+    [SenderContactName] nvarchar(255) NOT NULL DEFAULT '',
+    [SenderTelephoneNo] nvarchar(255) NOT NULL DEFAULT '',
+    [SenderAreaID] bigint NOT NULL DEFAULT 0,
+    [PickupFlag] int NOT NULL DEFAULT 0,
+    [PickupDate] datetime NULL,
+    [PickupTimeFrom] datetime NULL,
+    [PickupTimeTo] datetime NULL,
+    [ReceiverID] bigint NOT NULL DEFAULT 0,
+    [ReceiverManAddress] int NOT NULL DEFAULT 0,
+    [ReceiverAddressID] bigint NOT NULL DEFAULT 0,
+    [ReceiverName] nvarchar(255) NOT NULL DEFAULT '',
+    [ReceiverContactName] nvarchar(255) NOT NULL DEFAULT '',
+    [ReceiverTelephoneNo] nvarchar(255) NOT NULL DEFAULT '',
+    [ReceiverAreaID] bigint NOT NULL DEFAULT 0,
+    [DeliveryFlag] int NOT NULL DEFAULT 0,
+    [DeliveryDate] datetime NULL,
+    [DeliveryTimeFrom] datetime NULL,
+    [DeliveryTimeTo] datetime NULL,
+    [ActualDeliveryDate] datetime NULL,
+    [ActualDeliveryTime] datetime NULL,
+    [FinancialStatusID] bigint NOT NULL DEFAULT 0,
+    [PhysicalStatusID] bigint NOT NULL DEFAULT 0,
+    [Instructions] nvarchar(max) NOT NULL DEFAULT '',
+    [FreightTypeID] bigint NOT NULL DEFAULT 0,
+    [SalesmanID] bigint NOT NULL DEFAULT 0,
+    [PrintedFlag] int NOT NULL DEFAULT 0,
+    [PODRequiredFlag] int NOT NULL DEFAULT 0,
+    [TransportModeID] bigint NOT NULL DEFAULT 0,
+    [ChargeZoneID] bigint NOT NULL DEFAULT 0,
+    [DGClassID] bigint NOT NULL DEFAULT 0,
+    [DGSubClassID] bigint NOT NULL DEFAULT 0,
+    [DGUNIDNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [DGShippingDesc] nvarchar(255) NOT NULL DEFAULT '',
+    [DGPAckGroupID] bigint NOT NULL DEFAULT 0,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [SubTotal] decimal(18,6) NOT NULL DEFAULT 0,
+    [OrgSubTotal] decimal(18,6) NOT NULL DEFAULT 0,
+    [OverrideSubTotal] int NOT NULL DEFAULT 0,
+    [ExtraCharges] decimal(18,6) NOT NULL DEFAULT 0,
+    [Tax] decimal(18,6) NOT NULL DEFAULT 0,
+    [Total] decimal(18,6) NOT NULL DEFAULT 0,
+    [Note] nvarchar(max) NOT NULL DEFAULT '',
+    [Forwarding_PreforwarderID] bigint NOT NULL DEFAULT 0,
+    [Forwarding_OnforwarderID] bigint NOT NULL DEFAULT 0,
+    [Forwarding_PreforwardingReference] nvarchar(255) NOT NULL DEFAULT '',
+    [Forwarding_OnforwardingReference] nvarchar(255) NOT NULL DEFAULT '',
+    [InsurerOfGoods] nvarchar(255) NOT NULL DEFAULT '',
+    [InsuredValue] float NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [DateEntered] datetime NULL,
+    [AutoPickup] int NOT NULL DEFAULT 0,
+    [AutoDelivery] int NOT NULL DEFAULT 0,
+    [CubicWeight] float NOT NULL DEFAULT 0,
+    [ChargeWeight] float NOT NULL DEFAULT 0,
+    [CubicOnForwardWeight] float NOT NULL DEFAULT 0,
+    [ChargeOnForwardWeight] float NOT NULL DEFAULT 0,
+    [CustomerManAddress] int NOT NULL DEFAULT 0,
+    [CustomerAddress] nvarchar(255) NOT NULL DEFAULT '',
+    [CustomerContactName] nvarchar(255) NOT NULL DEFAULT '',
+    [CustomerName] nvarchar(255) NOT NULL DEFAULT '',
+    [InvoiceID] bigint NOT NULL DEFAULT 0,
+    [CNQuoteID] bigint NOT NULL DEFAULT 0,
+    [CustomerOrderID] bigint NOT NULL DEFAULT 0,
+    [ConsignImported] int NOT NULL DEFAULT 0,
+    [WebUserID] bigint NOT NULL DEFAULT 0,
+    [PickupDepotID] bigint NOT NULL DEFAULT 0,
+    [DeliveryDepotID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentTemplateExtraCharges] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ChargeID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [Priority] int NOT NULL DEFAULT 0,
+    [Quantity] float NOT NULL DEFAULT 0,
+    [FixedAmount] float NOT NULL DEFAULT 0,
+    [Rate] float NOT NULL DEFAULT 0,
+    [TaxID] bigint NOT NULL DEFAULT 0,
+    [TaxAmount] float NOT NULL DEFAULT 0,
+    [Total] float NOT NULL DEFAULT 0,
+    [Comment] nvarchar(max) NOT NULL DEFAULT '',
+    [Override] int NOT NULL DEFAULT 0,
+    [GLAccountID] bigint NOT NULL DEFAULT 0,
+    [AutoPopulated] int NOT NULL DEFAULT 0,
+    [AutoPopulatedByContext] int NOT NULL DEFAULT 0,
+    [AutoPopulatedLinkID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentTemplateLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [LineNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [Reference] nvarchar(255) NOT NULL DEFAULT '',
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [CommodityID] bigint NOT NULL DEFAULT 0,
+    [Items] decimal(18,6) NOT NULL DEFAULT 0,
+    [Pallets] decimal(18,6) NOT NULL DEFAULT 0,
+    [PalletTypeID] bigint NOT NULL DEFAULT 0,
+    [PalletSpaces] decimal(18,6) NOT NULL DEFAULT 0,
+    [Weight] float NOT NULL DEFAULT 0,
+    [Width] decimal(18,6) NOT NULL DEFAULT 0,
+    [Length] decimal(18,6) NOT NULL DEFAULT 0,
+    [Height] decimal(18,6) NOT NULL DEFAULT 0,
+    [Cubic] float NOT NULL DEFAULT 0,
+    [ChargeQuantity] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargingMethodID] bigint NOT NULL DEFAULT 0,
+    [ChargeRate] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargeFixedAmt] decimal(18,6) NOT NULL DEFAULT 0,
+    [MinChargeAmt] decimal(18,6) NOT NULL DEFAULT 0,
+    [TaxID] bigint NOT NULL DEFAULT 0,
+    [LineTax] float NOT NULL DEFAULT 0,
+    [LineTotal] float NOT NULL DEFAULT 0,
+    [Comment] nvarchar(max) NOT NULL DEFAULT '',
+    [DGClassID] bigint NOT NULL DEFAULT 0,
+    [DGSubClassID] bigint NOT NULL DEFAULT 0,
+    [DGUNIDNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [DGShippingDesc] nvarchar(255) NOT NULL DEFAULT '',
+    [DGPackGroupID] bigint NOT NULL DEFAULT 0,
+    [DGPackTypeDesc] nvarchar(255) NOT NULL DEFAULT '',
+    [DGNumberOfPacks] int NOT NULL DEFAULT 0,
+    [DGQty] float NOT NULL DEFAULT 0,
+    [DG_UOMID] bigint NOT NULL DEFAULT 0,
+    [FreightTypeID] bigint NOT NULL DEFAULT 0,
+    [DGFreightFlag] int NOT NULL DEFAULT 0,
+    [UOMID] bigint NOT NULL DEFAULT 0,
+    [DeclaredItems] decimal(18,6) NOT NULL DEFAULT 0,
+    [DeclaredPallets] decimal(18,6) NOT NULL DEFAULT 0,
+    [DeclaredWeight] float NOT NULL DEFAULT 0,
+    [DeclaredWidth] float NOT NULL DEFAULT 0,
+    [DeclaredLength] float NOT NULL DEFAULT 0,
+    [DeclaredHeight] float NOT NULL DEFAULT 0,
+    [DeclaredCubic] float NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_Container] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ContainerTypeID] bigint NOT NULL DEFAULT 0,
+    [ContainerNo] nvarchar(255) NOT NULL DEFAULT '',
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [Active] int NOT NULL DEFAULT 1,
+    [CreatedDate] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [CreatedBy] bigint NOT NULL DEFAULT 0,
+    [LastUpdatedBy] bigint NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [Weight] bigint NOT NULL DEFAULT 0,
+    [CustomerContainer] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ContainerTracking] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ContainerID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [DepotID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [ArrivedDate] datetime NULL,
+    [SenderReceiverID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [TransportPackageID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_DriverDocument] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DriverID] bigint NOT NULL DEFAULT 0,
+    [FileName] nvarchar(255) NOT NULL DEFAULT '',
+    [DisplayFileName] nvarchar(255) NOT NULL DEFAULT '',
+    [WhenAdded] datetime NULL,
+    [AddedByID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_DriverPayment] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PaymentNo] nvarchar(255) NOT NULL DEFAULT '',
+    [PaymentDate] datetime NULL,
+    [DriverID] bigint NOT NULL DEFAULT 0,
+    [RunsheetID] bigint NOT NULL DEFAULT 0,
+    [OperatingDepotID] bigint NOT NULL DEFAULT 0,
+    [ReasonID] bigint NOT NULL DEFAULT 0,
+    [Amount] float NOT NULL DEFAULT 0,
+    [Remarks] nvarchar(255) NOT NULL DEFAULT '',
+    [Active] int NOT NULL DEFAULT 1,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [TMS_DriverPaymtDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DriverPaymtHeaderID] bigint NOT NULL DEFAULT 0,
+    [WorkingDate] datetime NULL,
+    [WorkingHours] float NOT NULL DEFAULT 0,
+    [LineNotes] nvarchar(max) NOT NULL DEFAULT '',
+    [HourlyRate] float NOT NULL DEFAULT 0,
+    [LineTotalCost] nvarchar(255) NOT NULL DEFAULT '',
+    [TypeID] bigint NOT NULL DEFAULT 0,
+    [Override] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_DriverPaymtHeader] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PaymentNo] nvarchar(255) NOT NULL DEFAULT '',
+    [PaymentDate] datetime NULL,
+    [DriverID] bigint NOT NULL DEFAULT 0,
+    [HourlyRate] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalDeliveryHours] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalPickupHours] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalDeliveryCost] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalPickupCost] decimal(18,6) NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NOT NULL DEFAULT '',
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [GLLocationID] bigint NOT NULL DEFAULT 0,
+    [CreatedBy] bigint NOT NULL DEFAULT 0,
+    [LastUpdatedBy] bigint NOT NULL DEFAULT 0,
+    [CreatedDate] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [Printed] int NOT NULL DEFAULT 0,
+    [NetAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalTax] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [InvoiceID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_DriverRoute] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [DriverID] bigint NOT NULL DEFAULT 0,
+    [ManifestLineID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ItemNo] int NOT NULL DEFAULT 0,
+    [OrderPosition] int NOT NULL DEFAULT 0,
+    [LastUpdatedBy] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [TMS_FreightTypeProfile] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Name] nvarchar(255) NOT NULL DEFAULT '',
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [CommodityID] bigint NOT NULL DEFAULT 0,
+    [FreightTypeID] bigint NOT NULL DEFAULT 0,
+    [DGUNIDNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [DGClassID] bigint NOT NULL DEFAULT 0,
+    [DGPackGroupID] bigint NOT NULL DEFAULT 0,
+    [DGShippingDesc] nvarchar(255) NOT NULL DEFAULT '',
+    [Weight] decimal(18,6) NOT NULL DEFAULT 0,
+    [Length] decimal(18,6) NOT NULL DEFAULT 0,
+    [Width] decimal(18,6) NOT NULL DEFAULT 0,
+    [Height] decimal(18,6) NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [CreatedDate] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [LastUpdatedBy] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_GPSConsignment] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [GPSConsignmentID] nvarchar(255) NOT NULL DEFAULT '',
+    [GPSUnitID] nvarchar(255) NOT NULL DEFAULT '',
+    [GPSStatus] nvarchar(255) NOT NULL DEFAULT '',
+    [GPSText] nvarchar(max) NOT NULL DEFAULT '',
+    [GPSJobFound] int NOT NULL DEFAULT 0,
+    [GPSDateTime] datetime NULL,
+    [LANTAVIAJobFound] int NOT NULL DEFAULT 0,
+    [LANTAVIATrackingID] bigint NOT NULL DEFAULT 0,
+    [LANTAVIAConsignmentID] bigint NOT NULL DEFAULT 0,
+    [LANTAVIAManifestID] bigint NOT NULL DEFAULT 0,
+    [LANTAVIAChangedDate] datetime NULL,
+    [ICSGPSRequest] nvarchar(255) NOT NULL DEFAULT '',
+    [ICSGPSRequestDate] datetime NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [GPSFleetID] bigint NOT NULL DEFAULT 0,
+    [LANTAVIAFleetID] bigint NOT NULL DEFAULT 0,
+    [LANTAVIAUnitID] nvarchar(255) NOT NULL DEFAULT '',
+    [GPSVehicle] nvarchar(255) NOT NULL DEFAULT '',
+    [GPSDriver] nvarchar(255) NOT NULL DEFAULT '',
+    [LANTAVIAOrderPosition] int NOT NULL DEFAULT 0,
+    [GPSOrderPosition] int NOT NULL DEFAULT 0,
+    [Processed] int NOT NULL DEFAULT 0,
+    [ICSGPSSystemID] bigint NOT NULL DEFAULT 0,
+    [GPSStartTime] datetime NULL,
+    [GPSPickupTime] datetime NULL,
+    [GPSCompleteTime] datetime NULL,
+    [PODRequested] datetime NULL,
+    [PODObtained] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_GPSDriver] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DriverID] bigint NOT NULL DEFAULT 0,
+    [GPSDriverID] bigint NOT NULL DEFAULT 0,
+    [FleetID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ManifestActivity] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TypeID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [LastUpdated] datetime NULL,
+    [LastUpdatedBy] bigint NOT NULL DEFAULT 0,
+    [DurationDay] decimal(18,6) NOT NULL DEFAULT 0,
+    [DurationHour] decimal(18,6) NOT NULL DEFAULT 0,
+    [DurationMinute] decimal(18,6) NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [TMS_ManifestConsignmentCost] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [Cost] float NOT NULL DEFAULT 0,
+    [Override] int NOT NULL DEFAULT 0,
+    [DateUpdated] datetime NULL,
+    [ManifestRevenue] decimal(18,6) NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ManifestLineNotDeliveredReason] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ManifestLineID] bigint NOT NULL DEFAULT 0,
+    [ReasonID] bigint NOT NULL DEFAULT 0,
+    [ReasonNote] nvarchar(max) NOT NULL DEFAULT '',
+    [CreatedDateTime] datetime NULL,
+    [CreatedUserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ManifestTemplate] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Pickup_Monday] int NOT NULL DEFAULT 0,
+    [Pickup_Tuesday] int NOT NULL DEFAULT 0,
+    [Pickup_Wednesday] int NOT NULL DEFAULT 0,
+    [Pickup_Thursday] int NOT NULL DEFAULT 0,
+    [Pickup_Friday] int NOT NULL DEFAULT 0,
+    [Pickup_Saturday] int NOT NULL DEFAULT 0,
+    [Pickup_Sunday] int NOT NULL DEFAULT 0,
+    [AutoCreate] int NOT NULL DEFAULT 0,
+    [AutoCreate_StartDate] datetime NULL,
+    [AutoCreate_EndDate] datetime NULL,
+    [AutoCreate_DaysPriorToPickup] int NOT NULL DEFAULT 0,
+    [Code] nvarchar(255) NOT NULL DEFAULT '',
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [FromDepotID] bigint NOT NULL DEFAULT 0,
+    [ToDepotID] bigint NOT NULL DEFAULT 0,
+    [DeliveryRunID] bigint NOT NULL DEFAULT 0,
+    [RouteCodeID] bigint NOT NULL DEFAULT 0,
+    [VehicleTypeID] bigint NOT NULL DEFAULT 0,
+    [LoadTypeID] bigint NOT NULL DEFAULT 0,
+    [DriverID] bigint NOT NULL DEFAULT 0,
+    [FleetID] bigint NOT NULL DEFAULT 0,
+    [TruckID] bigint NOT NULL DEFAULT 0,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [SubcontractorID] bigint NOT NULL DEFAULT 0,
+    [CarrierID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ManifestTimes] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [TimeTypeID] bigint NOT NULL DEFAULT 0,
+    [EstStartTime] datetime NULL,
+    [EstEndTime] datetime NULL
+)
+GO
+
+CREATE TABLE [TMS_Odometer] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [FleetID] bigint NOT NULL DEFAULT 0,
+    [InstallDate] datetime NULL,
+    [InstallOdomKms] int NOT NULL DEFAULT 0,
+    [Offset] int NOT NULL DEFAULT 0,
+    [RetiredDate] datetime NULL,
+    [RetireOdomKms] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_OdometerReading] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [FleetID] bigint NOT NULL DEFAULT 0,
+    [ReadDate] datetime NULL,
+    [IndicatedOdomKms] int NOT NULL DEFAULT 0,
+    [ActualOdomKms] int NOT NULL DEFAULT 0,
+    [TypeID] bigint NOT NULL DEFAULT 0,
+    [DateEntered] datetime NULL,
+    [Confirmed] int NOT NULL DEFAULT 0,
+    [ReferenceID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_POD] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DriverID] bigint NOT NULL DEFAULT 0,
+    [DateSigned] datetime NULL,
+    [ReceivedBy] nvarchar(255) NOT NULL DEFAULT '',
+    [ConditionID] bigint NOT NULL DEFAULT 0,
+    [ConditionNote] nvarchar(max) NOT NULL DEFAULT '',
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [DateArrived] datetime NULL,
+    [PDAUID] nvarchar(255) NOT NULL DEFAULT '',
+    [PODReasonID] bigint NOT NULL DEFAULT 0,
+    [SignatureImage] varbinary(max) NULL,
+    [Lat] float NOT NULL DEFAULT 0,
+    [Long] float NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_POD_CNItemLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PODID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [CNItemLineID] bigint NOT NULL DEFAULT 0,
+    [ManifestLineID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_POP] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DriverID] bigint NOT NULL DEFAULT 0,
+    [ReasonID] bigint NOT NULL DEFAULT 0,
+    [ReasonNote] nvarchar(max) NOT NULL DEFAULT '',
+    [Lat] float NOT NULL DEFAULT 0,
+    [Long] float NOT NULL DEFAULT 0,
+    [Signature] varbinary(max) NULL,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [DateTime] datetime NULL,
+    [DateArrived] datetime NULL,
+    [ProcessedDatetime] datetime NULL,
+    [TransportPackageID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_POP_CNItemLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ManifestLineID] bigint NOT NULL DEFAULT 0,
+    [CNItemLineID] bigint NOT NULL DEFAULT 0,
+    [ReasonID] bigint NOT NULL DEFAULT 0,
+    [TailLiftOnPickupFlag] int NOT NULL DEFAULT 0,
+    [SideLoaderOnPickupFlag] int NOT NULL DEFAULT 0,
+    [ProcessedDatetime] datetime NULL,
+    [ReasonNote] nvarchar(max) NOT NULL DEFAULT '',
+    [POPID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_PreDeliveryConfirmation] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [SenderReceiverID] bigint NOT NULL DEFAULT 0,
+    [ManifestStartDate] datetime NULL,
+    [ManifestFinishDate] datetime NULL,
+    [ConsignmentDeliveryDate] datetime NULL,
+    [DateCreated] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [UpdatedByID] bigint NOT NULL DEFAULT 0,
+    [BookedWith] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [TMS_PreDeliveryConfirmationLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PreDeliveryConfirmationID] bigint NOT NULL DEFAULT 0,
+    [ReferenceTableID] bigint NOT NULL DEFAULT 0,
+    [ReferenceTableTypeID] bigint NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NOT NULL DEFAULT '',
+    [ConfirmResultID] bigint NOT NULL DEFAULT 0,
+    [ConfirmedDeliveryDate] datetime NULL,
+    [AttemptNumber] int NOT NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [ResultCode] nvarchar(255) NOT NULL DEFAULT '',
+    [ResultEnumValue] decimal(18,6) NOT NULL DEFAULT 0,
+    [DateInManifestRange] datetime NULL
+)
+GO
+
+CREATE TABLE [TMS_QAAnswer] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ReferenceType] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [DriverID] bigint NOT NULL DEFAULT 0,
+    [VehicleTypeID] bigint NOT NULL DEFAULT 0,
+    [FleetID] bigint NOT NULL DEFAULT 0,
+    [QuestionSetID] bigint NOT NULL DEFAULT 0,
+    [Latitude] float NOT NULL DEFAULT 0,
+    [Longitude] float NOT NULL DEFAULT 0,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [AnswerTime] datetime NULL,
+    [SignatureImage] varbinary(max) NULL,
+    [TripPlanID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_QAAnswerLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [QAAnswerID] bigint NOT NULL DEFAULT 0,
+    [QuestionSetLineID] bigint NOT NULL DEFAULT 0,
+    [QuestionSetLineNo] int NOT NULL DEFAULT 0,
+    [SpawnedFromQuestionID] bigint NOT NULL DEFAULT 0,
+    [QuestionID] bigint NOT NULL DEFAULT 0,
+    [Question] nvarchar(255) NOT NULL DEFAULT '',
+    [AnswerType] int NOT NULL DEFAULT 0,
+    [AnswerText] nvarchar(max) NOT NULL DEFAULT '',
+    [AnswerNumber] decimal(18,6) NOT NULL DEFAULT 0,
+    [DisplayOrder] int NOT NULL DEFAULT 0,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [LastUpdatedByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [AnswerReferenceID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_SubcontractorCommodity] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SubcontractorID] bigint NOT NULL DEFAULT 0,
+    [CommodityID] bigint NOT NULL DEFAULT 0,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [MinQuantity] float NOT NULL DEFAULT 0,
+    [MaxQuantity] float NOT NULL DEFAULT 0,
+    [PreferredCarrierFlag] int NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [EnteredDate] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [EnteredByID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_SubcontractorCommodityCombination] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SubcontractorCommodityID] bigint NOT NULL DEFAULT 0,
+    [CommodityID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_SubcontractorInvoiceUpload] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SubcontractorCode] nvarchar(255) NOT NULL DEFAULT '',
+    [InvoiceNo] nvarchar(255) NOT NULL DEFAULT '',
+    [UploadDateTime] datetime NULL,
+    [ManifestNo] nvarchar(255) NOT NULL DEFAULT '',
+    [ConsignmentNo] nvarchar(255) NOT NULL DEFAULT '',
+    [Charges] decimal(18,6) NOT NULL DEFAULT 0,
+    [Processed] int NOT NULL DEFAULT 0,
+    [Reversed] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_SubcontractorManifestImport] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SubcontractorCode] nvarchar(255) NOT NULL DEFAULT '',
+    [ManifestNo] nvarchar(255) NOT NULL DEFAULT '',
+    [InvoiceNo] nvarchar(255) NOT NULL DEFAULT '',
+    [Cost] decimal(18,6) NOT NULL DEFAULT 0,
+    [UploadDateTime] datetime NULL
+)
+GO
+
+CREATE TABLE [TMS_SubcontractorZoneLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SubcontractorZoneID] bigint NOT NULL DEFAULT 0,
+    [PostCodeID] bigint NOT NULL DEFAULT 0,
+    [DepotCode] nvarchar(255) NOT NULL DEFAULT '',
+    [SubcontractorID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_TransportPackage] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PackageNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [FromDepotID] bigint NOT NULL DEFAULT 0,
+    [ToDepotID] bigint NOT NULL DEFAULT 0,
+    [PickupAddressID] bigint NOT NULL DEFAULT 0,
+    [PickupAreaID] bigint NOT NULL DEFAULT 0,
+    [DestinationAddressID] bigint NOT NULL DEFAULT 0,
+    [DestinationAreaID] bigint NOT NULL DEFAULT 0,
+    [WhenCreated] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [ContainerID] bigint NOT NULL DEFAULT 0,
+    [PackageTypeID] bigint NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NOT NULL DEFAULT '',
+    [FleetID] bigint NOT NULL DEFAULT 0,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [PrintedFlag] int NOT NULL DEFAULT 0,
+    [DeliverAsPackage] int NOT NULL DEFAULT 0,
+    [ExternalCommodityID] bigint NOT NULL DEFAULT 0,
+    [BookingReference] nvarchar(255) NOT NULL DEFAULT '',
+    [CNItemLineID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_TransportPackageAudit] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TransportPackageID] bigint NOT NULL DEFAULT 0,
+    [ActionID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [CNItemLineID] bigint NOT NULL DEFAULT 0,
+    [DateChanged] datetime NULL,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [DepotID] bigint NOT NULL DEFAULT 0,
+    [SourceID] bigint NOT NULL DEFAULT 0,
+    [WebUserID] bigint NOT NULL DEFAULT 0,
+    [VersionNumber] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [TMS_TransportPackageLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CNItemLineID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [PrevPlanningID] bigint NOT NULL DEFAULT 0,
+    [IsScanned] int NOT NULL DEFAULT 0,
+    [TransportPackageID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_TransportPackageManifestLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TransportPackageID] bigint NOT NULL DEFAULT 0,
+    [ManifestLineID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [CNItemLineID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WebConsignmentField] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [WebUserID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentFieldID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+-- The orders, purchases, creditor invoices and warehouse charges that the transport classes read and write.
+CREATE TABLE [CRM_Notes] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AssignedToUserID] bigint NOT NULL DEFAULT 0,
+    [CategoryID] bigint NOT NULL DEFAULT 0,
+    [CodeID] bigint NOT NULL DEFAULT 0,
+    [CompletionDate] datetime NULL,
+    [Contact] nvarchar(255) NOT NULL DEFAULT '',
+    [CreatedByUserID] bigint NOT NULL DEFAULT 0,
+    [CreatedDateTime] datetime NULL,
+    [CreditorID] bigint NOT NULL DEFAULT 0,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [Detail] nvarchar(255) NOT NULL DEFAULT '',
+    [DocReferenceID] bigint NOT NULL DEFAULT 0,
+    [DocReferenceType] int NOT NULL DEFAULT 0,
+    [FollowupDate] datetime NULL,
+    [IsProspect] int NOT NULL DEFAULT 0,
+    [LastReminder] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [LastUpdatedByUserID] bigint NOT NULL DEFAULT 0,
+    [ManagerID] bigint NOT NULL DEFAULT 0,
+    [NextDueDate] datetime NULL,
+    [NotesTypeID] bigint NOT NULL DEFAULT 0,
+    [PreviousTaskID] bigint NOT NULL DEFAULT 0,
+    [ProgressionStatusID] bigint NOT NULL DEFAULT 0,
+    [ProspectID] bigint NOT NULL DEFAULT 0,
+    [RecurrenceFlag] int NOT NULL DEFAULT 0,
+    [RecurrenceInterval] int NOT NULL DEFAULT 0,
+    [RecurrenceIntervalID] bigint NOT NULL DEFAULT 0,
+    [Reference] nvarchar(255) NOT NULL DEFAULT '',
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [TxnDate] datetime NULL,
+    [TxnNo] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [FMS_CreditorInvoice] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AdjustNoteFlag] int NOT NULL DEFAULT 0,
+    [AdjustNoteInvoiceID] bigint NOT NULL DEFAULT 0,
+    [ApprovedbyID] bigint NOT NULL DEFAULT 0,
+    [BasCategoryID] bigint NOT NULL DEFAULT 0,
+    [BasGSTFreeAmount] float NOT NULL DEFAULT 0,
+    [CreditorID] bigint NOT NULL DEFAULT 0,
+    [CurrencyID] bigint NOT NULL DEFAULT 0,
+    [Discount] float NOT NULL DEFAULT 0,
+    [DocReferenceID] bigint NOT NULL DEFAULT 0,
+    [DocReferenceTypeID] bigint NOT NULL DEFAULT 0,
+    [DoNotApplyTax] int NOT NULL DEFAULT 0,
+    [DoNotBackCalcTax] int NOT NULL DEFAULT 0,
+    [DueDate] datetime NULL,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [ExchangeRate] float NOT NULL DEFAULT 0,
+    [FlagField1] int NOT NULL DEFAULT 0,
+    [FlagField2] int NOT NULL DEFAULT 0,
+    [FlagField3] int NOT NULL DEFAULT 0,
+    [GLPeriodID] bigint NOT NULL DEFAULT 0,
+    [GrossAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [InvoiceDate] datetime NULL,
+    [InvoiceDoc] nvarchar(255) NOT NULL DEFAULT '',
+    [InvoiceNo] nvarchar(255) NOT NULL DEFAULT '',
+    [InvoicePrinted] int NOT NULL DEFAULT 0,
+    [InvoiceRef] nvarchar(255) NOT NULL DEFAULT '',
+    [InvoiceUpdated] int NOT NULL DEFAULT 0,
+    [IsDistributed] int NOT NULL DEFAULT 0,
+    [IsNegativeGSTFree] int NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUpdatedByID] bigint NOT NULL DEFAULT 0,
+    [NettAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NOT NULL DEFAULT '',
+    [NumField1] float NOT NULL DEFAULT 0,
+    [NumField2] float NOT NULL DEFAULT 0,
+    [PaymentApprovedFlag] int NOT NULL DEFAULT 0,
+    [PaymentHoldID] bigint NOT NULL DEFAULT 0,
+    [PurchaseCreditID] bigint NOT NULL DEFAULT 0,
+    [PurchaseOrderID] bigint NOT NULL DEFAULT 0,
+    [PurchaseOrderNo_FreeText] nvarchar(max) NOT NULL DEFAULT '',
+    [RecipientCreated] bigint NOT NULL DEFAULT 0,
+    [ReconciliatedFlag] int NOT NULL DEFAULT 0,
+    [Reference] nvarchar(255) NOT NULL DEFAULT '',
+    [SenderReceiverID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [TaxAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [TextField1] nvarchar(255) NOT NULL DEFAULT '',
+    [TextField2] nvarchar(255) NOT NULL DEFAULT '',
+    [WhenApproved] datetime NULL
+)
+GO
+
+CREATE TABLE [FMS_CreditorInvoiceManifest] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Amount] decimal(18,6) NOT NULL DEFAULT 0,
+    [CreditorInvoiceID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PurchaseOrder] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [OrderNo] nvarchar(255) NOT NULL DEFAULT '',
+    [SupplierSenderReceiverID] bigint NOT NULL DEFAULT 0,
+    [SupplierID] bigint NOT NULL DEFAULT 0,
+    [OrderTypeID] bigint NOT NULL DEFAULT 0,
+    [BackOrderNo] nvarchar(255) NOT NULL DEFAULT '',
+    [CurrencyID] bigint NOT NULL DEFAULT 0,
+    [SupplierName] nvarchar(255) NOT NULL DEFAULT '',
+    [ReceiverName] nvarchar(255) NOT NULL DEFAULT '',
+    [PrintedFlag] int NOT NULL DEFAULT 0,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [OrderDate] datetime NULL,
+    [SupplierContact] nvarchar(255) NOT NULL DEFAULT '',
+    [SupplierTelephone] nvarchar(255) NOT NULL DEFAULT '',
+    [SupplierFax] nvarchar(255) NOT NULL DEFAULT '',
+    [ReceiverContact] nvarchar(255) NOT NULL DEFAULT '',
+    [DateWanted] datetime NULL,
+    [Reference] nvarchar(255) NOT NULL DEFAULT '',
+    [DeliveryDocketNo] nvarchar(255) NOT NULL DEFAULT '',
+    [AuthorisedByID] bigint NOT NULL DEFAULT 0,
+    [Instructions] nvarchar(max) NOT NULL DEFAULT '',
+    [SubTotal] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalExtraCharges] float NOT NULL DEFAULT 0,
+    [Tax] float NOT NULL DEFAULT 0,
+    [TotalAmount] float NOT NULL DEFAULT 0,
+    [OrderNotes] nvarchar(max) NOT NULL DEFAULT '',
+    [SalesOrderID] bigint NOT NULL DEFAULT 0,
+    [AllowBackorderFlag] int NOT NULL DEFAULT 0,
+    [PrincipalID] bigint NOT NULL DEFAULT 0,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [ReceiptDate] datetime NULL,
+    [ReceiptedByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdatedByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [ActualReceiptDate] datetime NULL,
+    [ReceiptNotes] nvarchar(max) NOT NULL DEFAULT '',
+    [IncotermID] bigint NOT NULL DEFAULT 0,
+    [BuyExchangeRateOrig] float NOT NULL DEFAULT 0,
+    [BuyExchangeRate] float NOT NULL DEFAULT 0,
+    [OrigCurrencyID] bigint NOT NULL DEFAULT 0,
+    [SupplierManFlag] int NOT NULL DEFAULT 0,
+    [SupplierAddressID] bigint NOT NULL DEFAULT 0,
+    [ReceiverManFlag] int NOT NULL DEFAULT 0,
+    [ReceiverAddressID] bigint NOT NULL DEFAULT 0,
+    [ReceiverTelephone] nvarchar(255) NOT NULL DEFAULT '',
+    [AllowEarlyFlag] int NOT NULL DEFAULT 0,
+    [ShipVia] nvarchar(255) NOT NULL DEFAULT '',
+    [CustomerOrderID] bigint NOT NULL DEFAULT 0,
+    [FinancialStatusID] bigint NOT NULL DEFAULT 0,
+    [ETADate] datetime NULL,
+    [LocalSubTotal] float NOT NULL DEFAULT 0,
+    [LocalTotalExtraCharges] float NOT NULL DEFAULT 0,
+    [LocalTax] float NOT NULL DEFAULT 0,
+    [LocalTotalAmount] float NOT NULL DEFAULT 0,
+    [ChargeZoneID] bigint NOT NULL DEFAULT 0,
+    [OverseasOrder] int NOT NULL DEFAULT 0,
+    [InvoiceID] bigint NOT NULL DEFAULT 0,
+    [MaxNumberUsed] int NOT NULL DEFAULT 0,
+    [ExtMovementFlag] int NOT NULL DEFAULT 0,
+    [ExportedDate] datetime NULL,
+    [CostsNotUpdated] int NOT NULL DEFAULT 0,
+    [CostPort] nvarchar(255) NOT NULL DEFAULT '',
+    [PaymentTermsID] bigint NOT NULL DEFAULT 0,
+    [IsReCalcExchangeRate] int NOT NULL DEFAULT 0,
+    [ExpectedCartons] decimal(18,6) NOT NULL DEFAULT 0,
+    [AllowReceiptByCarton] int NOT NULL DEFAULT 0,
+    [TotalCartons] int NOT NULL DEFAULT 0,
+    [StockReportedFlag] int NOT NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [PostProcessed] nvarchar(255) NOT NULL DEFAULT '',
+    [UpdateDateTimeOffset] datetime NULL,
+    [AssignedToID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PurchaseOrderCostUpdate] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [UpdateNo] nvarchar(255) NOT NULL DEFAULT '',
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [DateEntered] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [StatusID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PurchaseOrderCostUpdateExtraCharges] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PurchaseOrderCostUpdateID] bigint NOT NULL DEFAULT 0,
+    [CreditorInvoiceID] bigint NOT NULL DEFAULT 0,
+    [ExtraChargeID] bigint NOT NULL DEFAULT 0,
+    [ChargeAmount] float NOT NULL DEFAULT 0,
+    [ApportionMethodID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PurchaseOrderCostUpdateLineExtraCharge] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PurchaseOrderCostUpdateID] bigint NOT NULL DEFAULT 0,
+    [PurchaseOrderLineID] bigint NOT NULL DEFAULT 0,
+    [PurchaseOrderID] bigint NOT NULL DEFAULT 0,
+    [ProductCost] float NOT NULL DEFAULT 0,
+    [ExtraChargeID] bigint NOT NULL DEFAULT 0,
+    [ManualOverrideFlag] int NOT NULL DEFAULT 0,
+    [ProductCostPerc] float NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PurchaseOrderExtraCharges] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PurchaseOrderID] bigint NOT NULL DEFAULT 0,
+    [ChargeID] bigint NOT NULL DEFAULT 0,
+    [Comment] nvarchar(max) NOT NULL DEFAULT '',
+    [ChargePriority] int NOT NULL DEFAULT 0,
+    [ChargeQuantity] int NOT NULL DEFAULT 0,
+    [ChargeTaxID] bigint NOT NULL DEFAULT 0,
+    [TaxRate] float NOT NULL DEFAULT 0,
+    [Tax] float NOT NULL DEFAULT 0,
+    [ChargeTotal] float NOT NULL DEFAULT 0,
+    [ManualOverride] int NOT NULL DEFAULT 0,
+    [ChargeRate] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargeUOMID] bigint NOT NULL DEFAULT 0,
+    [ProductGroupID] bigint NOT NULL DEFAULT 0,
+    [LocalChargeTotal] float NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PurchaseOrderLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PurchaseOrderID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [QtyOrdered] float NOT NULL DEFAULT 0,
+    [ProductUOMID] bigint NOT NULL DEFAULT 0,
+    [SOHQtyOrdered] float NOT NULL DEFAULT 0,
+    [QtyConfirmed] float NOT NULL DEFAULT 0,
+    [SOHQtyConfirmed] float NOT NULL DEFAULT 0,
+    [QtyReceived] float NOT NULL DEFAULT 0,
+    [SOHQtyReceived] float NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NOT NULL DEFAULT '',
+    [OriginalDate] datetime NULL,
+    [ShippingDate] datetime NULL,
+    [LineStatusID] bigint NOT NULL DEFAULT 0,
+    [ETADate] datetime NULL,
+    [PurchaseCategoryID] bigint NOT NULL DEFAULT 0,
+    [CustomerOrderID] bigint NOT NULL DEFAULT 0,
+    [ManufactJobID] bigint NOT NULL DEFAULT 0,
+    [UnitCost] float NOT NULL DEFAULT 0,
+    [OrigUnitCost] float NOT NULL DEFAULT 0,
+    [OrigPurchaseOrderLineID] bigint NOT NULL DEFAULT 0,
+    [LineExtendedCost] float NOT NULL DEFAULT 0,
+    [Tax] float NOT NULL DEFAULT 0,
+    [LineTotal] float NOT NULL DEFAULT 0,
+    [TaxID] bigint NOT NULL DEFAULT 0,
+    [JobExtMovementID] bigint NOT NULL DEFAULT 0,
+    [LocalUnitCost] float NOT NULL DEFAULT 0,
+    [LocalExtendedCost] float NOT NULL DEFAULT 0,
+    [QtyBackOrder] float NOT NULL DEFAULT 0,
+    [ExciseID] bigint NOT NULL DEFAULT 0,
+    [ExciseUnit] float NOT NULL DEFAULT 0,
+    [ExciseRate] float NOT NULL DEFAULT 0,
+    [ManualPrice] int NOT NULL DEFAULT 0,
+    [BatchCardID] bigint NOT NULL DEFAULT 0,
+    [PromotionPriceID] bigint NOT NULL DEFAULT 0,
+    [PurchaseRequestLineID] bigint NOT NULL DEFAULT 0,
+    [PromoDiscValue] float NOT NULL DEFAULT 0,
+    [CurrentStockOnHand] float NOT NULL DEFAULT 0,
+    [ServiceJobID] bigint NOT NULL DEFAULT 0,
+    [LocalLandedUnitCost] decimal(18,6) NOT NULL DEFAULT 0,
+    [SalesOrderID] bigint NOT NULL DEFAULT 0,
+    [PackageTypeID] bigint NOT NULL DEFAULT 0,
+    [ImportDutyPct] float NOT NULL DEFAULT 0,
+    [PurchaseFreightPct] float NOT NULL DEFAULT 0,
+    [ImportDutyAmtLocal] float NOT NULL DEFAULT 0,
+    [PurchaseFreightAmtLocal] float NOT NULL DEFAULT 0,
+    [LineNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [SpecialPriceFlag] int NOT NULL DEFAULT 0,
+    [DiscountAmount] float NOT NULL DEFAULT 0,
+    [DiscountPerc] float NOT NULL DEFAULT 0,
+    [DiscountedUnitCost] float NOT NULL DEFAULT 0,
+    [ProductDesc] nvarchar(255) NOT NULL DEFAULT '',
+    [WarehouseStockOnHand] decimal(18,6) NOT NULL DEFAULT 0,
+    [Batched] int NOT NULL DEFAULT 0,
+    [GUID] nvarchar(50) NOT NULL DEFAULT '',
+    [StockOrderID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SalesOrder] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [OrderNo] nvarchar(255) NOT NULL DEFAULT '',
+    [BackOrderNo] nvarchar(255) NOT NULL DEFAULT '',
+    [CustomerReference] nvarchar(255) NOT NULL DEFAULT '',
+    [OrderDate] datetime NULL,
+    [CustomerID] bigint NOT NULL DEFAULT 0,
+    [ProspectID] bigint NOT NULL DEFAULT 0,
+    [EmployeeID] bigint NOT NULL DEFAULT 0,
+    [CustomerPickupFlag] int NOT NULL DEFAULT 0,
+    [DestinationID] bigint NOT NULL DEFAULT 0,
+    [DestinationManAddress] int NOT NULL DEFAULT 0,
+    [DestinationAddressID] bigint NOT NULL DEFAULT 0,
+    [DestinationAreaID] bigint NOT NULL DEFAULT 0,
+    [DestinationName] nvarchar(255) NOT NULL DEFAULT '',
+    [DestinationContactName] nvarchar(255) NOT NULL DEFAULT '',
+    [DestinationTelephoneNo] nvarchar(255) NOT NULL DEFAULT '',
+    [DeliveryDate] datetime NULL,
+    [DeliveryTimeFrom] datetime NULL,
+    [DeliveryTimeTo] datetime NULL,
+    [DeliveryFlag] int NOT NULL DEFAULT 0,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [DispatchBinID] bigint NOT NULL DEFAULT 0,
+    [OperationalStatusID] bigint NOT NULL DEFAULT 0,
+    [FinancialStatusID] bigint NOT NULL DEFAULT 0,
+    [OrderPrinted] int NOT NULL DEFAULT 0,
+    [DespatchDockedPrinted] int NOT NULL DEFAULT 0,
+    [SubTotal] float NOT NULL DEFAULT 0,
+    [TotalExtraCharges] float NOT NULL DEFAULT 0,
+    [Tax] float NOT NULL DEFAULT 0,
+    [TotalAmount] float NOT NULL DEFAULT 0,
+    [LocalSubTotal] float NOT NULL DEFAULT 0,
+    [LocalTotalExtraCharges] float NOT NULL DEFAULT 0,
+    [LocalTax] float NOT NULL DEFAULT 0,
+    [LocalTotalAmount] float NOT NULL DEFAULT 0,
+    [ExciseDutyAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [IsExciseExempt] int NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [ChargeZoneID] bigint NOT NULL DEFAULT 0,
+    [DeliveryRunID] bigint NOT NULL DEFAULT 0,
+    [DateEntered] datetime NULL,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [SalesmanID] bigint NOT NULL DEFAULT 0,
+    [SalesAreaID] bigint NOT NULL DEFAULT 0,
+    [TaxExemptFlag] int NOT NULL DEFAULT 0,
+    [TaxExempt] nvarchar(255) NOT NULL DEFAULT '',
+    [InvoiceID] bigint NOT NULL DEFAULT 0,
+    [CarrierID] bigint NOT NULL DEFAULT 0,
+    [CreditStock] int NOT NULL DEFAULT 0,
+    [IsDirectInvoice] int NOT NULL DEFAULT 0,
+    [IsCreditNote] int NOT NULL DEFAULT 0,
+    [QuoteID] bigint NOT NULL DEFAULT 0,
+    [CreditInvoiceID] bigint NOT NULL DEFAULT 0,
+    [CreditReasonID] bigint NOT NULL DEFAULT 0,
+    [Instructions] nvarchar(max) NOT NULL DEFAULT '',
+    [DespatchDate] datetime NULL,
+    [InvoiceDate] datetime NULL,
+    [TaxTypeID] bigint NOT NULL DEFAULT 0,
+    [SalesOrderID] bigint NOT NULL DEFAULT 0,
+    [AllowPartialBackorders] int NOT NULL DEFAULT 0,
+    [DeliveryRequired] int NOT NULL DEFAULT 0,
+    [AssignedToID] bigint NOT NULL DEFAULT 0,
+    [Operator] nvarchar(255) NOT NULL DEFAULT '',
+    [DespatchedByID] bigint NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NOT NULL DEFAULT '',
+    [NumField1] bigint NOT NULL DEFAULT 0,
+    [NumField2] bigint NOT NULL DEFAULT 0,
+    [FlagField1] int NOT NULL DEFAULT 0,
+    [FlagField2] int NOT NULL DEFAULT 0,
+    [ConsignmentReference] nvarchar(255) NOT NULL DEFAULT '',
+    [BulkPickSlipID] bigint NOT NULL DEFAULT 0,
+    [TextField1] nvarchar(255) NOT NULL DEFAULT '',
+    [TextField2] nvarchar(255) NOT NULL DEFAULT '',
+    [TextField3] nvarchar(255) NOT NULL DEFAULT '',
+    [SubcontractorID] bigint NOT NULL DEFAULT 0,
+    [TransportModeID] bigint NOT NULL DEFAULT 0,
+    [ReceiverPort] nvarchar(255) NOT NULL DEFAULT '',
+    [TotalCartons] decimal(18,6) NOT NULL DEFAULT 0,
+    [WeighbridgeDocket] nvarchar(255) NOT NULL DEFAULT '',
+    [IsImported] int NOT NULL DEFAULT 0,
+    [OrderTypeID] bigint NOT NULL DEFAULT 0,
+    [MFGWarehouseID] bigint NOT NULL DEFAULT 0,
+    [ProFormaInvoiceID] bigint NOT NULL DEFAULT 0,
+    [ExportedDate] datetime NULL,
+    [OrderChangedDate] datetime NULL,
+    [ManCustomerName] nvarchar(255) NOT NULL DEFAULT '',
+    [ManCustomerAddress] nvarchar(255) NOT NULL DEFAULT '',
+    [ManCustomerContact] nvarchar(255) NOT NULL DEFAULT '',
+    [MaxNumberUsed] int NOT NULL DEFAULT 0,
+    [ExternalConsignmentNo] nvarchar(255) NOT NULL DEFAULT '',
+    [OrderSourceID] bigint NOT NULL DEFAULT 0,
+    [IncotermID] bigint NOT NULL DEFAULT 0,
+    [IndentPurchaseOrderID] bigint NOT NULL DEFAULT 0,
+    [ExternalID] nvarchar(255) NOT NULL DEFAULT '',
+    [CurrencyID] bigint NOT NULL DEFAULT 0,
+    [ExchangeRate] decimal(18,6) NOT NULL DEFAULT 0,
+    [Reference] nvarchar(255) NOT NULL DEFAULT '',
+    [AllowReceiptByCarton] int NOT NULL DEFAULT 0,
+    [ActualDespatchDate] datetime NULL,
+    [StockReOrderID] bigint NOT NULL DEFAULT 0,
+    [WebUserID] bigint NOT NULL DEFAULT 0,
+    [ManCustAddressFlag] int NOT NULL DEFAULT 0,
+    [TemplateID] bigint NOT NULL DEFAULT 0,
+    [CarrierLabelFileName] nvarchar(255) NOT NULL DEFAULT '',
+    [BoxNumber] int NOT NULL DEFAULT 0,
+    [SourceID] bigint NOT NULL DEFAULT 0,
+    [ServiceID] bigint NOT NULL DEFAULT 0,
+    [OrderLinesTypeID] bigint NOT NULL DEFAULT 0,
+    [FreightCost] decimal(18,6) NOT NULL DEFAULT 0,
+    [IsTransfer] int NOT NULL DEFAULT 0,
+    [GUID] nvarchar(50) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [SalesOrderBulkSlip] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DateCreated] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [CustomerID] bigint NOT NULL DEFAULT 0,
+    [DateWanted] datetime NULL,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [PrintNumber] int NOT NULL DEFAULT 0,
+    [PrintNeededFlag] int NOT NULL DEFAULT 0,
+    [ManifestCounter] int NOT NULL DEFAULT 0,
+    [ShortPickFlag] int NOT NULL DEFAULT 0,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [WarehouseAreaID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [CarrierID] bigint NOT NULL DEFAULT 0,
+    [LinesTypeID] bigint NOT NULL DEFAULT 0,
+    [AssignedToID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [SlipNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [SalesOrderLIne] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [QtyShipped] float NOT NULL DEFAULT 0,
+    [TaxID] bigint NOT NULL DEFAULT 0,
+    [LineNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [QtyOrdered] float NOT NULL DEFAULT 0,
+    [BackOrderQty] float NOT NULL DEFAULT 0,
+    [UnitPrice] decimal(18,6) NOT NULL DEFAULT 0,
+    [LineExtension] float NOT NULL DEFAULT 0,
+    [DiscountAmount] float NOT NULL DEFAULT 0,
+    [Tax] float NOT NULL DEFAULT 0,
+    [LineTotal] float NOT NULL DEFAULT 0,
+    [Comment] nvarchar(max) NOT NULL DEFAULT '',
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [DespatchDate] datetime NULL,
+    [SOHQtyShipped] float NOT NULL DEFAULT 0,
+    [SOHQtyOrdered] float NOT NULL DEFAULT 0,
+    [PurchaseOrderLineID] bigint NOT NULL DEFAULT 0,
+    [NonInventory] int NOT NULL DEFAULT 0,
+    [SalesOrderID] bigint NOT NULL DEFAULT 0,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [ProductUOMID] bigint NOT NULL DEFAULT 0,
+    [UnitCost] float NOT NULL DEFAULT 0,
+    [ExciseID] bigint NOT NULL DEFAULT 0,
+    [ExciseUnit] float NOT NULL DEFAULT 0,
+    [ExciseRate] float NOT NULL DEFAULT 0,
+    [TaxRate] float NOT NULL DEFAULT 0,
+    [SOHQuantity] float NOT NULL DEFAULT 0,
+    [DiscPercentage] float NOT NULL DEFAULT 0,
+    [UnitPriceInclTax] decimal(18,6) NOT NULL DEFAULT 0,
+    [ManualPrice] int NOT NULL DEFAULT 0,
+    [CataloguePrice] int NOT NULL DEFAULT 0,
+    [ManualCost] int NOT NULL DEFAULT 0,
+    [Tint] nvarchar(255) NOT NULL DEFAULT '',
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ExternalConsignmentReference] nvarchar(255) NOT NULL DEFAULT '',
+    [UnitPriceDiscPerc] decimal(18,6) NOT NULL DEFAULT 0,
+    [SystemPrice] decimal(18,6) NOT NULL DEFAULT 0,
+    [KiloPriced] int NOT NULL DEFAULT 0,
+    [TotalWeightEntered] int NOT NULL DEFAULT 0,
+    [TotalWeight] decimal(18,6) NOT NULL DEFAULT 0,
+    [PromotionPriceID] bigint NOT NULL DEFAULT 0,
+    [LineTypeID] bigint NOT NULL DEFAULT 0,
+    [LineCompleted] int NOT NULL DEFAULT 0,
+    [OrigSalesOrderLineID] bigint NOT NULL DEFAULT 0,
+    [ProductDesc] nvarchar(255) NOT NULL DEFAULT '',
+    [LocalUnitPrice] decimal(18,6) NOT NULL DEFAULT 0,
+    [LocalLineExtension] float NOT NULL DEFAULT 0,
+    [InvoiceLineID] bigint NOT NULL DEFAULT 0,
+    [ConsolidPickingSlipID] bigint NOT NULL DEFAULT 0,
+    [OnCostFreight] float NOT NULL DEFAULT 0,
+    [TotalVolume] decimal(18,6) NOT NULL DEFAULT 0,
+    [PricingEffectiveID] bigint NOT NULL DEFAULT 0,
+    [GUID] nvarchar(50) NOT NULL DEFAULT '',
+    [DGClassID] bigint NOT NULL DEFAULT 0,
+    [DGSubClassID] bigint NOT NULL DEFAULT 0,
+    [DGPackGroupID] bigint NOT NULL DEFAULT 0,
+    [DGUNIDNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [DGEPGNumber] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [StockOrder] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [OrderNo] nvarchar(255) NOT NULL DEFAULT '',
+    [PrincipalID] bigint NOT NULL DEFAULT 0,
+    [PrincipalManFlag] int NOT NULL DEFAULT 0,
+    [PrincipalSenderID] bigint NOT NULL DEFAULT 0,
+    [PrincipalAddressID] bigint NOT NULL DEFAULT 0,
+    [SupplierID] bigint NOT NULL DEFAULT 0,
+    [SupplierManFlag] int NOT NULL DEFAULT 0,
+    [SupplierAddressID] bigint NOT NULL DEFAULT 0,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [ReceiverManFlag] int NOT NULL DEFAULT 0,
+    [ReceiverAddressID] bigint NOT NULL DEFAULT 0,
+    [OrderDate] datetime NULL,
+    [DateWanted] datetime NULL,
+    [CustomerOrderID] bigint NOT NULL DEFAULT 0,
+    [OrderTypeID] bigint NOT NULL DEFAULT 0,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [PrintedFlag] int NOT NULL DEFAULT 0,
+    [CurrencyID] bigint NOT NULL DEFAULT 0,
+    [BuyExchangeRate] float NOT NULL DEFAULT 0,
+    [SellExchangeRate] float NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [FinancialStatusID] bigint NOT NULL DEFAULT 0,
+    [ETADate] datetime NULL,
+    [ReceiptDate] datetime NULL,
+    [ReceiptedByID] bigint NOT NULL DEFAULT 0,
+    [SubTotal] float NOT NULL DEFAULT 0,
+    [TotalExtraCharges] float NOT NULL DEFAULT 0,
+    [Tax] float NOT NULL DEFAULT 0,
+    [TotalAmount] float NOT NULL DEFAULT 0,
+    [ChargeZoneID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [DateEntered] datetime NULL,
+    [OverseasOrder] int NOT NULL DEFAULT 0,
+    [AssignedToID] bigint NOT NULL DEFAULT 0,
+    [ImportedFlag] int NOT NULL DEFAULT 0,
+    [RequiresPickup] int NOT NULL DEFAULT 0,
+    [BackOrderNo] nvarchar(255) NOT NULL DEFAULT '',
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ChargeTypeID] bigint NOT NULL DEFAULT 0,
+    [PrincipalName] nvarchar(255) NOT NULL DEFAULT '',
+    [PrincipalContact] nvarchar(255) NOT NULL DEFAULT '',
+    [PrincipalTelephone] nvarchar(255) NOT NULL DEFAULT '',
+    [PrincipalFax] nvarchar(255) NOT NULL DEFAULT '',
+    [SupplierName] nvarchar(255) NOT NULL DEFAULT '',
+    [SupplierContact] nvarchar(255) NOT NULL DEFAULT '',
+    [SupplierTelephone] nvarchar(255) NOT NULL DEFAULT '',
+    [SupplierFax] nvarchar(255) NOT NULL DEFAULT '',
+    [ReceiverName] nvarchar(255) NOT NULL DEFAULT '',
+    [ReceiverContact] nvarchar(255) NOT NULL DEFAULT '',
+    [ReceiverTelephone] nvarchar(255) NOT NULL DEFAULT '',
+    [AllowEarlyFlag] int NOT NULL DEFAULT 0,
+    [AllowPartialFlag] int NOT NULL DEFAULT 0,
+    [ShipVia] nvarchar(255) NOT NULL DEFAULT '',
+    [Reference] nvarchar(255) NOT NULL DEFAULT '',
+    [Instructions] nvarchar(max) NOT NULL DEFAULT '',
+    [OrderNotes] nvarchar(max) NOT NULL DEFAULT '',
+    [DeliveryDocketNo] nvarchar(255) NOT NULL DEFAULT '',
+    [ReceiptNotes] nvarchar(max) NOT NULL DEFAULT '',
+    [SupplierInvoiceNo] nvarchar(255) NOT NULL DEFAULT '',
+    [JobReference] nvarchar(255) NOT NULL DEFAULT '',
+    [CustomerReference] nvarchar(255) NOT NULL DEFAULT '',
+    [AllItemsScanned] int NOT NULL DEFAULT 0,
+    [IsStockReturn] int NOT NULL DEFAULT 0,
+    [CustomerDocRef] nvarchar(255) NOT NULL DEFAULT '',
+    [ReleaseForReceipt] int NOT NULL DEFAULT 0,
+    [CreatedFromCustomerOrder] int NOT NULL DEFAULT 0,
+    [ExternalOrderType] nvarchar(255) NOT NULL DEFAULT '',
+    [PrincipalWHCode] nvarchar(255) NOT NULL DEFAULT '',
+    [ExternalInvoiceStatus] nvarchar(255) NOT NULL DEFAULT '',
+    [UserDefined1] nvarchar(255) NOT NULL DEFAULT '',
+    [UserDefined2] nvarchar(255) NOT NULL DEFAULT '',
+    [UserDefined3] nvarchar(255) NOT NULL DEFAULT '',
+    [PickupNotificationSent] int NOT NULL DEFAULT 0,
+    [PickupDate] datetime NULL,
+    [HaveEmailedFlag] int NOT NULL DEFAULT 0,
+    [IsTransfer] int NOT NULL DEFAULT 0,
+    [GradeID] bigint NOT NULL DEFAULT 0,
+    [WebUserID] bigint NOT NULL DEFAULT 0,
+    [EDIResponsePrincipalWH] nvarchar(100) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [StockOrderExtraCharges] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockOrderID] bigint NOT NULL DEFAULT 0,
+    [ChargeID] bigint NOT NULL DEFAULT 0,
+    [ChargePriority] int NOT NULL DEFAULT 0,
+    [ChargeQuantity] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargeTaxID] bigint NOT NULL DEFAULT 0,
+    [TaxRate] float NOT NULL DEFAULT 0,
+    [Tax] float NOT NULL DEFAULT 0,
+    [ChargeTotal] float NOT NULL DEFAULT 0,
+    [ManualOverride] int NOT NULL DEFAULT 0,
+    [ChargeRate] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargeUOMID] bigint NOT NULL DEFAULT 0,
+    [ProductGroupID] bigint NOT NULL DEFAULT 0,
+    [AutoPopulated] int NOT NULL DEFAULT 0,
+    [Comment] nvarchar(max) NOT NULL DEFAULT '',
+    [AutoPopulatedByContext] int NOT NULL DEFAULT 0,
+    [AutoPopulatedLinkID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StockOrderLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockOrderID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [QtyOrdered] float NOT NULL DEFAULT 0,
+    [ProductUOMID] bigint NOT NULL DEFAULT 0,
+    [SOHQtyOrdered] float NOT NULL DEFAULT 0,
+    [QtyConfirmed] float NOT NULL DEFAULT 0,
+    [SOHQtyConfirmed] float NOT NULL DEFAULT 0,
+    [QtyReceived] float NOT NULL DEFAULT 0,
+    [SOHQtyReceived] float NOT NULL DEFAULT 0,
+    [OriginalDate] datetime NULL,
+    [ShippingDate] datetime NULL,
+    [LineStatusID] bigint NOT NULL DEFAULT 0,
+    [ETADate] datetime NULL,
+    [CustomerOrderID] bigint NOT NULL DEFAULT 0,
+    [UnitCost] float NOT NULL DEFAULT 0,
+    [JobNoID] bigint NOT NULL DEFAULT 0,
+    [OrigStockOrderLineID] bigint NOT NULL DEFAULT 0,
+    [ServiceQuantity] float NOT NULL DEFAULT 0,
+    [ServiceID] bigint NOT NULL DEFAULT 0,
+    [ServiceRate] float NOT NULL DEFAULT 0,
+    [FixedServiceAmount] float NOT NULL DEFAULT 0,
+    [ServiceUOMID] bigint NOT NULL DEFAULT 0,
+    [LineExtendedCost] float NOT NULL DEFAULT 0,
+    [Tax] float NOT NULL DEFAULT 0,
+    [LineTotal] float NOT NULL DEFAULT 0,
+    [TaxID] bigint NOT NULL DEFAULT 0,
+    [GMPurchaseOrderID] bigint NOT NULL DEFAULT 0,
+    [CustomerOrderedQty] decimal(18,6) NOT NULL DEFAULT 0,
+    [ManualOverride] int NOT NULL DEFAULT 0,
+    [UnitSell] float NOT NULL DEFAULT 0,
+    [ExternalHeight] float NOT NULL DEFAULT 0,
+    [ExternalWidth] float NOT NULL DEFAULT 0,
+    [ExternalLength] float NOT NULL DEFAULT 0,
+    [ExternalCubic] float NOT NULL DEFAULT 0,
+    [ExternalCustomerCode] nvarchar(255) NOT NULL DEFAULT '',
+    [ExternalWeight] float NOT NULL DEFAULT 0,
+    [IsReceiveZero] int NOT NULL DEFAULT 0,
+    [LineNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [Notes] nvarchar(max) NOT NULL DEFAULT '',
+    [ProductDesc] nvarchar(255) NOT NULL DEFAULT '',
+    [CustomerLineRef] nvarchar(255) NOT NULL DEFAULT '',
+    [CustomerOrderedProductCode] nvarchar(255) NOT NULL DEFAULT '',
+    [ExternalInvoiceNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [CustomerPONumber] nvarchar(255) NOT NULL DEFAULT '',
+    [CustomerProductCode] nvarchar(255) NOT NULL DEFAULT '',
+    [CustomerLineNo] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [WMS_ConsolChargeDoc] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsolChargeID] bigint NOT NULL DEFAULT 0,
+    [DocumentID] bigint NOT NULL DEFAULT 0,
+    [DocumentType] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_ConsolChargeSummary] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ChargeTypeID] bigint NOT NULL DEFAULT 0,
+    [ProductGroupID] bigint NOT NULL DEFAULT 0,
+    [ChargeQuantity] float NOT NULL DEFAULT 0,
+    [UOMID] bigint NOT NULL DEFAULT 0,
+    [ChargeZoneID] bigint NOT NULL DEFAULT 0,
+    [LineTotal] float NOT NULL DEFAULT 0,
+    [ConsolChargeID] bigint NOT NULL DEFAULT 0,
+    [ChargeDate] datetime NULL,
+    [ChargeRate] float NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_PalletLoad] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [LoadNo] nvarchar(255) NOT NULL DEFAULT '',
+    [CustomerID] bigint NOT NULL DEFAULT 0,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [NumPallets] int NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL
+)
+GO
+
+CREATE TABLE [WMS_PalletLoadLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PalletLoadID] bigint NOT NULL DEFAULT 0,
+    [PackageID] bigint NOT NULL DEFAULT 0,
+    [SalesOrderLineID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_PalletTracking] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ReferenceTypeID] bigint NOT NULL DEFAULT 0,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [PalletTypeID] bigint NOT NULL DEFAULT 0,
+    [QtyIn] float NOT NULL DEFAULT 0,
+    [QtyOut] float NOT NULL DEFAULT 0,
+    [QtyExchange] float NOT NULL DEFAULT 0,
+    [PalletTransferNo] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [WMS_ServiceCharge] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ChargeTotal] float NOT NULL DEFAULT 0,
+    [Tax] float NOT NULL DEFAULT 0,
+    [SubTotal] decimal(18,6) NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NOT NULL DEFAULT '',
+    [ServiceChargeNo] nvarchar(255) NOT NULL DEFAULT '',
+    [CustomerReference] nvarchar(255) NOT NULL DEFAULT '',
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [ChargeDate] datetime NULL,
+    [Generated] int NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [InvoiceID] bigint NOT NULL DEFAULT 0,
+    [PrincipalID] bigint NOT NULL DEFAULT 0,
+    [DebtorID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_ServiceChargeLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Notes] nvarchar(max) NOT NULL DEFAULT '',
+    [ProductGroupID] bigint NOT NULL DEFAULT 0,
+    [LineTotal] float NOT NULL DEFAULT 0,
+    [Tax] float NOT NULL DEFAULT 0,
+    [UOMID] bigint NOT NULL DEFAULT 0,
+    [ChargeQuantity] float NOT NULL DEFAULT 0,
+    [ChargeRate] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargeTypeID] bigint NOT NULL DEFAULT 0,
+    [TaxID] bigint NOT NULL DEFAULT 0,
+    [ServiceChargeID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_StockDistribution] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [DocumentType] int NOT NULL DEFAULT 0,
+    [DocumentID] bigint NOT NULL DEFAULT 0,
+    [DocumentDate] datetime NULL,
+    [DistributedAmount] float NOT NULL DEFAULT 0,
+    [NeedsRedistributionFlag] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_WHArea] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AreaCode] nvarchar(255) NOT NULL DEFAULT '',
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [TemperatureZoneID] bigint NOT NULL DEFAULT 0,
+    [PrincipalID] bigint NOT NULL DEFAULT 0,
+    [DGClassID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [WMS_WHArea_ML] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [WMS_WHAreaID] bigint NOT NULL DEFAULT 0,
+    [LanguageID] bigint NOT NULL DEFAULT 0,
+    [AreaCode] nvarchar(255) NOT NULL DEFAULT '',
+    [Description] nvarchar(255) NOT NULL DEFAULT ''
 )
 GO
 
