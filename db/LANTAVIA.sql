@@ -4115,6 +4115,8 @@ CREATE TABLE [PDA_UpdateQueue] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [PDAUID] nvarchar(255) NOT NULL DEFAULT '',
     [UserID] bigint NOT NULL DEFAULT 0,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [DepotID] bigint NOT NULL DEFAULT 0,
     [DriverID] bigint NOT NULL DEFAULT 0,
     [DateSigned] datetime NULL,
     [Arrived] datetime NULL,
