@@ -5535,7 +5535,7 @@ CREATE TABLE [SalesOrderBulkSlip] (
 )
 GO
 
-CREATE TABLE [SalesOrderLIne] (
+CREATE TABLE [SalesOrderLine] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [QtyShipped] float NOT NULL DEFAULT 0,
     [TaxID] bigint NOT NULL DEFAULT 0,
