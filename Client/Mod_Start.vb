@@ -1,6 +1,7 @@
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("Client.Tests")>
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("BrataTec.Tests")>
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("DBStructure.Tests")>
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("TalleRel.Tests")>
 
 ''' <summary>
 ''' The client's start: reads Server.dat, opens the first database at its client address, sets up
@@ -41,6 +42,10 @@ Friend Module Mod_Start
 
         Dim typServerInfo As New IniFile.cls_ServerInfo
         If Not New IniFile.Processor(gchlHandler).LoadIniFile(typServerInfo, True, False) Then Return False
+        ' The server's web host (document storage) and the code of the database opened below.
+        DBStructure.Mod_GlobalVariables.sysInfo.ServerIP = typServerInfo.ServerIP
+        DBStructure.Mod_GlobalVariables.sysInfo.ServerPortNo = typServerInfo.ServerPort
+        DBStructure.Mod_GlobalVariables.sysInfo.DatabaseCode = typServerInfo.Databases(0).DatabaseCode
 
         Dim sconMain As New DBConnector.SQLServer
         With typServerInfo.Databases(0)

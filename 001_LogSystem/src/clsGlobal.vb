@@ -15,7 +15,7 @@ Public Class clsGlobal
     Public Shared Sub ConnectToLogFile(ByVal sLogFileName As String)
         Try
             Dim sPath As String = sLogFileName
-            If Not Path.IsPathRooted(sPath) Then sPath = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, sPath)
+            If Not Path.IsPathRooted(sPath) Then sPath = Path.Combine(Path.GetDirectoryName(GetType(clsGlobal).Assembly.Location), sPath)
 
             If gdbcConnector IsNot Nothing Then
                 If gdbcConnector.DatabaseName = sPath AndAlso gdbcConnector.ConnectionStatus = LANTAVIA.Enums.EConnectStatusType.Connected Then Exit Sub

@@ -4,7 +4,8 @@ Imports CommonLibrary
 ''' The tool's start. It opens the set-up form that the settings imply: DBTYPE=1 (MS Access, as
 ''' frmServerConfig_MSAccess writes it) opens frmServerConfig_MSAccess, more than one database
 ''' (DBCOUNT) opens frmServerConfig_MultiSQLServer, anything else frmServerConfig_MSSQLSERVER.
-''' A DBTYPE= or DBCOUNT= piece on the command line goes before the one in Server.dat.
+''' A DBTYPE= or DBCOUNT= piece on the command line goes before the one in Server.dat, and a
+''' command line for the SQL Server forms (SERVERNAME=, CREATENEWDB=) goes to them.
 ''' </summary>
 Friend Module Mod_Start
 
@@ -17,6 +18,7 @@ Friend Module Mod_Start
 			Dim sDBType As String = gcmlFunction.GetValueFromArray(saSettings, "DBTYPE=")
 			Dim sDBCount As String = gcmlFunction.GetValueFromArray(saSettings, "DBCOUNT=")
 			Dim sIniFileString As String = ""
+			If sDBType = "" AndAlso (gcmlFunction.GetValueFromArray(saSettings, "SERVERNAME=") <> "" OrElse gcmlFunction.GetValueFromArray(saSettings, "CREATENEWDB=") <> "") Then sDBType = "0"
 
 			If IO.File.Exists(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Server.dat")) Then
 				sIniFileString = IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Server.dat"))

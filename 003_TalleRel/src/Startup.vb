@@ -76,7 +76,7 @@ Public Class DocumentStorageController
         End Try
     End Function
 
-    <HttpPost("SaveDocumentStorage/{databaseCode}")>
+    <HttpPost("SaveDocumentStorage/{databaseCode?}")>
     Public Function SaveDocumentStorage(ByVal databaseCode As String, <FromBody> ByVal request As DocumentStorageRequest) As IActionResult
         Try
             If request Is Nothing OrElse request.DocumentStorage Is Nothing OrElse request.DocumentStorage.Filename = "" Then Return BadRequest()

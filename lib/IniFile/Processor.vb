@@ -111,7 +111,7 @@ Public Class Processor
     End Function
 
     Private Function GetIniFilePathName() As String
-        Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, cINIFile_Filename)
+        Return Path.Combine(Path.GetDirectoryName(GetType(Processor).Assembly.Location), cINIFile_Filename)
     End Function
 
     ''' <summary>

@@ -97,20 +97,31 @@ Public Class ServerConfigTests
         frmAgain.Close()
     End Sub
 
-    <Fact>
-    Public Sub CommandLine_WritesIniWithoutWindow()
+    Private Sub RunWithCommandLine(ByVal sCommandLine As String)
         Dim psiStart As New ProcessStartInfo(Process.GetCurrentProcess.MainModule.FileName,
-                                             """" & Path.Combine(_sFolder, "CalteFen.exe") & """ ""|SERVERNAME=CMD1|CREATENEWDB=1""")
+                                             """" & Path.Combine(_sFolder, "CalteFen.exe") & """ """ & sCommandLine & """")
         psiStart.UseShellExecute = False
         Using prcTool As Process = Process.Start(psiStart)
             Dim bEnded As Boolean = prcTool.WaitForExit(60000)
             If Not bEnded Then prcTool.Kill()
             Assert.True(bEnded)
         End Using
+    End Sub
 
+    <Fact>
+    Public Sub CommandLine_WritesIniWithoutWindow_AlsoAfterAnAccessSetUp()
+        RunWithCommandLine("|SERVERNAME=CMD1|CREATENEWDB=1")
         Dim typServerInfo As cls_ServerInfo = LoadIni()
         Assert.Equal("CMD1", typServerInfo.ServerName)
         Assert.Equal(1, typServerInfo.Databases.Count)
+
+        ' Server.dat now says MS Access (DBTYPE=1); the SQL Server command line still goes to its form.
+        Dim fdrDriver As New FormDriver
+        Dim frmAccess As frmServerConfig_MSAccess = FormDriver.Shown(New frmServerConfig_MSAccess)
+        FormDriver.SetText(frmAccess, "txtDatabaseName", "/srv/data/LANTAVIA.mdb")
+        fdrDriver.Click(frmAccess, "btnSave", fdrDriver.CloseBox)
+        RunWithCommandLine("|SERVERNAME=CMD9|CREATENEWDB=1")
+        Assert.Equal("CMD9", LoadIni().ServerName)
     End Sub
 
 End Class

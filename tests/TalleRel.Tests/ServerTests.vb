@@ -117,25 +117,23 @@ Public Class ServerTests
     End Sub
 
     <Fact>
-    Public Sub WebHostKeepsADocumentStorageFileByRecordAndRemovesIt()
+    Public Sub ClientSavesADocumentOnTheWebHostReadsItBackAndRemovesIt()
         Dim svcServer As New ServiceUnderTest
         svcServer.StartAsServiceManagerDoes()
         Try
-            Dim apiHelper As New CommonLibrary.APIHelper
-            Dim sUrl As String = "http://127.0.0.1:" & cWebPort & "/api/DocumentStorage/"
-            ' As clsDocumentStorage sends them: the record under the client's database code, read
-            ' back by its ID alone and removed by ID and code.
-            Dim typDocument As New cls_DocumentStorage With {.ID = 7, .Filename = "Invoice 42.pdf", ._FileContent = {37, 80, 68, 70}, ._FileContent_Changed = True}
-            Assert.True(apiHelper.SaveDocumentStorage(sUrl & "SaveDocumentStorage/MAIN", New With {.DocumentStorage = typDocument}).IsSuccessStatusCode)
+            ' The client's start on the same Server.dat gives the web host's address and the database's code.
+            Assert.True(Client.Mod_Start.Initialise())
+            Client.Mod_Start.gchlHandler.SuppressMessages = True
+            Dim typDocument As New cls_DocumentStorage With {.Description = "Invoice 42", .Filename = "Invoice 42.pdf", ._FileContent = {37, 80, 68, 70}, ._FileContent_Changed = True}
+            Assert.True(DBStructure.clsDocumentStorage.InsertDocumentStorage(typDocument, Client.Mod_Start.gtypConnection))
+            Assert.True(File.Exists(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "DocumentStorage", "MAIN", CStr(typDocument.ID), "Invoice 42.pdf")))
 
-            Dim hrmAnswer As Http.HttpResponseMessage = apiHelper.GetDocumentStorage(sUrl & "GetDocumentStorage", "7", "")
-            Assert.True(hrmAnswer.IsSuccessStatusCode)
-            Dim typFile As cls_FileStructure = Newtonsoft.Json.JsonConvert.DeserializeObject(Of cls_FileStructure)(hrmAnswer.Content.ReadAsStringAsync.Result)
-            Assert.Equal(New Byte() {37, 80, 68, 70}, typFile.FileContent)
-            Assert.Equal("Invoice 42.pdf", typFile.Filename)
+            Dim sCopy As String = Path.Combine(Path.GetTempPath(), "Invoice 42 copy.pdf")
+            Assert.True(DBStructure.clsDocumentStorage.SaveFileToLocalDisk(typDocument.ID, sCopy, Client.Mod_Start.gtypConnection))
+            Assert.Equal(New Byte() {37, 80, 68, 70}, File.ReadAllBytes(sCopy))
 
-            Assert.True(apiHelper.RemoveDocumentStorage(sUrl & "RemoveDocumentStorage", "7", "MAIN").IsSuccessStatusCode)
-            Assert.Equal(HttpStatusCode.NotFound, apiHelper.GetDocumentStorage(sUrl & "GetDocumentStorage", "7", "").StatusCode)
+            Assert.True(DBStructure.clsDocumentStorage.DeleteDocumentStorage(typDocument, Client.Mod_Start.gtypConnection))
+            Assert.False(Directory.Exists(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "DocumentStorage", "MAIN", CStr(typDocument.ID))))
         Finally
             svcServer.StopAsServiceManagerDoes()
         End Try
@@ -315,10 +313,20 @@ Public Class ServerTests
     End Sub
 
     <Fact>
-    Public Sub InstallerNamesTheServiceFromTheSettingsFile()
-        Using typInstaller As New ProjectInstaller
+    Public Sub InstallerNamesTheServiceFromTheSettingsFileBesideTheServer()
+        ' As an installer tool creates it: in a domain whose base folder is the tool's own.
+        Dim sToolFolder As String = Path.Combine(Path.GetTempPath(), "InstallerTool")
+        Directory.CreateDirectory(sToolFolder)
+        ' The database provider is found from any folder, as the real one is (machine-wide).
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SqlServerStandIn.dll"), Path.Combine(sToolFolder, "SqlServerStandIn.dll"), True)
+        Dim appTool As AppDomain = AppDomain.CreateDomain("InstallerTool", Nothing,
+            New AppDomainSetup With {.ApplicationBase = sToolFolder, .ConfigurationFile = AppDomain.CurrentDomain.SetupInformation.ConfigurationFile})
+        Try
+            Dim typInstaller As ProjectInstaller = CType(appTool.CreateInstanceFromAndUnwrap(GetType(ProjectInstaller).Assembly.Location, GetType(ProjectInstaller).FullName), ProjectInstaller)
             Assert.Equal(cServerName, typInstaller.ServiceInstaller1.ServiceName)
             Assert.Equal(cServerName, typInstaller.ServiceInstaller1.DisplayName)
-        End Using
+        Finally
+            AppDomain.Unload(appTool)
+        End Try
     End Sub
 End Class
