@@ -3939,6 +3939,7 @@ CREATE TABLE [WMS_ProdWH] (
     [DateCreated] datetime NULL,
     [DateLastMovement] datetime NULL,
     [DateLastStocktake] datetime NULL,
+    [EstimatedLowStockDate] datetime NULL,
     [LastUpdated] datetime NULL,
     [Active] int NOT NULL DEFAULT 1
 )
@@ -4229,6 +4230,9 @@ CREATE TABLE [WMS_Package] (
     [InStocktake] int NOT NULL DEFAULT 0,
     [IsDespatched] int NOT NULL DEFAULT 0,
     [IsReserved] int NOT NULL DEFAULT 0,
+    [IsPrinted] int NOT NULL DEFAULT 0,
+    [DateDespatched] datetime NULL,
+    [DespatchedByID] bigint NOT NULL DEFAULT 0,
     [EnteredByID] bigint NOT NULL DEFAULT 0,
     [DateEntered] datetime NULL
 )
@@ -4266,6 +4270,1906 @@ INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTO
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3], [TextField4]) VALUES ('AUTO_NUMBER', 'STOCK_ADJUSTMENT', 'Stock adjustment', 8, 1, 'WMS_StockAdjustment', 'AdjustmentNo', 'ADJ', '')
 GO
 
+
+-- Product extras: descriptions, allergens, poison schedules, web and "has no" flags, locked products,
+-- supplier and customer product codes, product batches of documents, DG UN numbers, lab tests,
+-- principal defaults and pick method priorities.
+CREATE TABLE [ProductDescription] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NULL DEFAULT 0,
+    [ProductDescriptionTypeID] bigint NULL DEFAULT 0,
+    [FileTypeEnum] int NULL DEFAULT 0,
+    [FileContents] nvarchar(max) NULL,
+    [SEOTitle] nvarchar(255) NULL,
+    [SEODescription] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [ProductAllergen] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NULL DEFAULT 0,
+    [AllergenID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ProductHasNo] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NULL DEFAULT 0,
+    [HasNoID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ProductPoisonSchedule] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PoisonScheduleID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ProductWebsite] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NULL DEFAULT 0,
+    [WebsiteID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [LockedProducts] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NULL DEFAULT 0,
+    [SenderReceiverID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_SupplierProduct] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NULL DEFAULT 0,
+    [SupplierID] bigint NULL DEFAULT 0,
+    [ProductCode] nvarchar(255) NULL,
+    [ProductDescription] nvarchar(255) NULL,
+    [CurrentPrice] decimal(18,6) NULL DEFAULT 0,
+    [CurrentDate] datetime NULL,
+    [CurCurrencyID] bigint NULL DEFAULT 0,
+    [PreviousPrice] decimal(18,6) NULL DEFAULT 0,
+    [PreviousDate] datetime NULL,
+    [PrevCurrencyID] bigint NULL DEFAULT 0,
+    [Ranking] int NULL DEFAULT 0,
+    [MinOrderQty] decimal(18,6) NULL DEFAULT 0,
+    [OrderMultiple] decimal(18,6) NULL DEFAULT 0,
+    [FreightDetails] nvarchar(max) NULL,
+    [Comments] nvarchar(max) NULL,
+    [Active] int NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [UOMID] bigint NULL DEFAULT 0,
+    [LeadTime] bigint NULL DEFAULT 0,
+    [ApprovalStatusID] bigint NULL DEFAULT 0,
+    [ApprovedDate] datetime NULL,
+    [ReviewDate] datetime NULL,
+    [ApprovalNotes] nvarchar(max) NULL,
+    [DelivMo] int NULL DEFAULT 0,
+    [DelivTu] int NULL DEFAULT 0,
+    [DelivWe] int NULL DEFAULT 0,
+    [DelivTh] int NULL DEFAULT 0,
+    [DelivFr] int NULL DEFAULT 0,
+    [DelivSa] int NULL DEFAULT 0,
+    [DelivSu] int NULL DEFAULT 0,
+    [DirectDelivery] int NULL DEFAULT 0,
+    [TariffCode] nvarchar(255) NULL,
+    [ImportDutyPct] decimal(18,6) NULL DEFAULT 0,
+    [PurchaseFreightPct] decimal(18,6) NULL DEFAULT 0,
+    [Barcode] nvarchar(255) NULL,
+    [DirectDeliveryFlag] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_CustomerProduct] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductCode] nvarchar(255) NULL,
+    [ProductDescription] nvarchar(255) NULL,
+    [ProductID] bigint NULL DEFAULT 0,
+    [CustomerID] bigint NULL DEFAULT 0,
+    [Comments] nvarchar(max) NULL,
+    [Active] int NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [MinTrolleyLevel] int NULL DEFAULT 0,
+    [ShowOnWebFlag] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_RecentOrderedProd] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_ProductBatch] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DocumentType] int NULL DEFAULT 0,
+    [DocumentID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [DocumentLineID] bigint NULL DEFAULT 0,
+    [Quantity] decimal(18,6) NULL DEFAULT 0,
+    [GradeID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [AuthorisedUserID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [DG_UNIDInfo] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [UNIDText] nvarchar(max) NULL,
+    [DGClassID] int NULL DEFAULT 0,
+    [DGClassText] nvarchar(max) NULL,
+    [DGProperShippingDescription] nvarchar(255) NULL,
+    [Active] int NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0,
+    [EPGDocumentID] bigint NULL DEFAULT 0,
+    [Threshold] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [QA_ProductLabTest] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NULL DEFAULT 0,
+    [LabTestID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_PrincipalDefault] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [ProductGroupID] bigint NULL DEFAULT 0,
+    [StockOrderChargingUOM] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_PrincipalProdFieldDefault] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [FieldID] bigint NULL DEFAULT 0,
+    [ValueID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PickMethodPriority] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PickMethodID] bigint NULL DEFAULT 0,
+    [PickMethodEnum] int NULL DEFAULT 0,
+    [Ranking] int NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0
+)
+GO
+
+-- Bins and stock: bin restrictions, product bin ranges and pick faces, receipts of stock into bins
+-- (FIFO) and their transactions, revaluations, valuations, storage charge snapshots, targets,
+-- trolleys and minimum sales orders.
+CREATE TABLE [WMS_BinLocationAllergen] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [AllergenID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_BinLocationDGClass] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [DGClassID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_BinLocationPoison] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [PoisonScheduleID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_ProdWHBinRange] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductWarehouseID] bigint NULL DEFAULT 0,
+    [Ranking] int NULL DEFAULT 0,
+    [BinLocationFromID] bigint NULL DEFAULT 0,
+    [BinLocationToID] bigint NULL DEFAULT 0,
+    [MinStockLevel] decimal(18,6) NULL DEFAULT 0,
+    [MaxStockLevel] decimal(18,6) NULL DEFAULT 0,
+    [ReplenishMethodID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_ProdWHPickFace] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductWarehouseID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [MinQuantity] decimal(18,6) NULL DEFAULT 0,
+    [MaxQuantity] decimal(18,6) NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0,
+    [Active] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_ProdWHBatchBinReceipt] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ReferenceTypeID] bigint NULL DEFAULT 0,
+    [ReferenceID] bigint NULL DEFAULT 0,
+    [ReceiptDate] datetime NULL,
+    [SOHQty] decimal(18,6) NULL DEFAULT 0,
+    [ProdWHBatchBinID] bigint NULL DEFAULT 0,
+    [NegativeReceiptFlag] int NULL DEFAULT 0,
+    [ReferenceDetailLineID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_ProdWHBatchBinReceiptTransaction] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProdWHBatchBinReceiptID] bigint NULL DEFAULT 0,
+    [StockTransactionID] bigint NULL DEFAULT 0,
+    [SOHQty] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_ReceiptTransaction] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ReceiptID] bigint NULL DEFAULT 0,
+    [DocumentDate] datetime NULL,
+    [TransactionDate] datetime NULL,
+    [TransactionQty] decimal(18,6) NULL DEFAULT 0,
+    [TransactionType] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_StockRevaluation] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NULL DEFAULT 0,
+    [PrevCostPrice] decimal(18,6) NULL DEFAULT 0,
+    [UpdatedBy] bigint NULL DEFAULT 0,
+    [UpdatedDate] datetime NULL,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [SOHQty] decimal(18,6) NULL DEFAULT 0,
+    [NewCostPrice] decimal(18,6) NULL DEFAULT 0,
+    [PurchaseOrderID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_StockValuation] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Lastupdated] datetime NULL,
+    [UpdatedByID] bigint NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [ValuationDate] datetime NULL,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [StocktakeID] bigint NULL DEFAULT 0,
+    [ExportedFlag] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_StockValuationDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockValuationID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [SOHQty] decimal(18,6) NULL DEFAULT 0,
+    [WIPQty] decimal(18,6) NULL DEFAULT 0,
+    [UnitCost] decimal(18,6) NULL DEFAULT 0,
+    [ListPrice] decimal(18,6) NULL DEFAULT 0,
+    [ReceiptDate] datetime NULL
+)
+GO
+
+CREATE TABLE [WMS_StockValuationBatchBin] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockValuationID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [GradeID] bigint NULL DEFAULT 0,
+    [Serial_Batch] nvarchar(255) NULL,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [SOHQty] decimal(18,6) NULL DEFAULT 0,
+    [ReceiptDate] datetime NULL,
+    [WarehouseID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_StockSnapshotPrincipal] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockSnapshotID] bigint NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [GeneratedDate] datetime NULL,
+    [ReceiverID] bigint NULL DEFAULT 0,
+    [TotalDGPalletsCalc] decimal(18,6) NULL DEFAULT 0,
+    [TotalDGPalletsActual] decimal(18,6) NULL DEFAULT 0,
+    [TotalNonDGPalletsCalc] decimal(18,6) NULL DEFAULT 0,
+    [TotalNonDGPalletsActual] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_StockSnapshotDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NULL DEFAULT 0,
+    [StockSnapshotID] bigint NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [ChargeDate] datetime NULL,
+    [SOHQty] decimal(18,6) NULL DEFAULT 0,
+    [DGFlag] int NULL DEFAULT 0,
+    [ProductGroupID] bigint NULL DEFAULT 0,
+    [Storage_UOMID] bigint NULL DEFAULT 0,
+    [ReceiptDate] datetime NULL,
+    [PalletTypeID] bigint NULL DEFAULT 0,
+    [Volume] decimal(18,6) NULL DEFAULT 0,
+    [Serial_Batch] nvarchar(255) NULL,
+    [UOMID] bigint NULL DEFAULT 0,
+    [ReceiverID] bigint NULL DEFAULT 0,
+    [DespatchSOHQty] decimal(18,6) NULL DEFAULT 0,
+    [CalcPallets] decimal(18,6) NULL DEFAULT 0,
+    [DespatchPallets] decimal(18,6) NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_StockSnapshotDetailPackage] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PackageID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [StockSnapshotID] bigint NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [ChargeDate] datetime NULL
+)
+GO
+
+CREATE TABLE [WMS_StockSnapshotSummary] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockSnapshotID] bigint NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [ChargePallets] decimal(18,6) NULL DEFAULT 0,
+    [ProductGroupID] bigint NULL DEFAULT 0,
+    [PalletTypeID] bigint NULL DEFAULT 0,
+    [ChargeDate] datetime NULL,
+    [SOHQuantity] decimal(18,6) NULL DEFAULT 0,
+    [TotalCubic] decimal(18,6) NULL DEFAULT 0,
+    [DGStorageFlag] int NULL DEFAULT 0,
+    [UOMID] bigint NULL DEFAULT 0,
+    [ReceiverID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [Pallets] decimal(18,6) NULL DEFAULT 0,
+    [DespPallets] decimal(18,6) NULL DEFAULT 0,
+    [DespChargePallets] decimal(18,6) NULL DEFAULT 0,
+    [BinClassID] bigint NULL DEFAULT 0,
+    [BinCount] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_StockSnapshotExtraCharge] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockSnapshotID] bigint NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [SOHQuantity] decimal(18,6) NULL DEFAULT 0,
+    [ChargeDate] datetime NULL,
+    [UOMID] bigint NULL DEFAULT 0,
+    [TotalCubic] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_StocksnapshotPalletRental] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockSnapshotID] bigint NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [PalletTypeID] bigint NULL DEFAULT 0,
+    [SOHQuantity] decimal(18,6) NULL DEFAULT 0,
+    [ChargeDate] datetime NULL
+)
+GO
+
+CREATE TABLE [WMS_StockSnapshotTransaction] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockSnapshotID] bigint NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [Serial_Batch] nvarchar(255) NULL,
+    [GradeID] bigint NULL DEFAULT 0,
+    [Qty] decimal(18,6) NULL DEFAULT 0,
+    [TransactionDate] datetime NULL,
+    [TransactionType] int NULL DEFAULT 0,
+    [ReferenceID] bigint NULL DEFAULT 0,
+    [UserID] bigint NULL DEFAULT 0,
+    [ReasonID] bigint NULL DEFAULT 0,
+    [UOMID] bigint NULL DEFAULT 0,
+    [TransactionQty] decimal(18,6) NULL DEFAULT 0,
+    [DocumentDate] datetime NULL,
+    [UseByDate] datetime NULL,
+    [MFGDate] datetime NULL,
+    [Reference] nvarchar(255) NULL,
+    [PackageID] bigint NULL DEFAULT 0,
+    [ReferenceDetailLineID] bigint NULL DEFAULT 0,
+    [NonTraceSerialBatch] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [WMS_WarehouseTargets] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [TargetMonth] int NULL DEFAULT 0,
+    [AvgPerSale] decimal(18,6) NULL DEFAULT 0,
+    [ItemsPerTxn] decimal(18,6) NULL DEFAULT 0,
+    [StoreTarget] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_Trolley] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AddressID] bigint NULL DEFAULT 0,
+    [RequiresCreditNote] int NULL DEFAULT 0,
+    [SerialNo] nvarchar(255) NULL,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [DebtorID] bigint NULL DEFAULT 0,
+    [ReceiverID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [Capacity] decimal(18,6) NULL DEFAULT 0,
+    [CurrentLevel] decimal(18,6) NULL DEFAULT 0,
+    [Active] int NULL DEFAULT 0,
+    [SalesOrderID] bigint NULL DEFAULT 0,
+    [LastChecked] datetime NULL,
+    [RequiresLastRead] int NULL DEFAULT 0,
+    [ReturnConsignmentID] bigint NULL DEFAULT 0,
+    [TrolleyProductID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_MinSalesOrder] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CustomerGroupID] bigint NULL DEFAULT 0,
+    [CustomerID] bigint NULL DEFAULT 0,
+    [ProductGroupID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [Quantity] decimal(18,6) NULL DEFAULT 0,
+    [Multiple] decimal(18,6) NULL DEFAULT 0,
+    [Value] decimal(18,6) NULL DEFAULT 0,
+    [Weight] decimal(18,6) NULL DEFAULT 0,
+    [EffectiveFrom] datetime NULL,
+    [EffectiveTo] datetime NULL,
+    [Active] int NULL DEFAULT 0
+)
+GO
+
+-- Packages: package numbers, their lines, and the packages of each kind of order.
+CREATE TABLE [WMS_PackageNumber] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PackageNumber] nvarchar(255) NULL,
+    [BarCode] nvarchar(255) NULL,
+    [PackageTypeID] bigint NULL DEFAULT 0,
+    [StatusID] bigint NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [PrefixID] bigint NULL DEFAULT 0,
+    [ReservedUserID] bigint NULL DEFAULT 0,
+    [CreatedBy] bigint NULL DEFAULT 0,
+    [CreatedDate] datetime NULL
+)
+GO
+
+CREATE TABLE [WMS_PackageLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [Quantity] decimal(18,6) NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [GradeID] bigint NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [OrigQuantity] decimal(18,6) NULL DEFAULT 0,
+    [ChildPackageID] bigint NULL DEFAULT 0,
+    [StockNotesID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [CustomerOrderPackage] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CustomerOrderID] bigint NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [CreatedAfterDespatch] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StockOrderPackage] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockOrderID] bigint NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PurchaseOrderPackage] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PurchaseOrderID] bigint NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SalesOrderPackage] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SalesOrderID] bigint NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [CreatedAfterDespatch] int NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [Quantity] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StockMovementPackage] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockMovementID] bigint NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [FromBinLocationID] bigint NULL DEFAULT 0,
+    [ToBinLocationID] bigint NULL DEFAULT 0,
+    [ToBinCode] nvarchar(255) NULL,
+    [ToBinDesc] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [OrderShipmentDetailLabel] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [OrderShipmentDetailID] bigint NULL DEFAULT 0,
+    [ItemNo] int NULL DEFAULT 0,
+    [Barcode] nvarchar(255) NULL,
+    [BarcodeFormatEnum] int NULL DEFAULT 0
+)
+GO
+
+-- Customer orders: bulk pick slips, the change log, import exceptions and the PDA's repick queue.
+CREATE TABLE [CustomerOrderBulkSlip] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AssignedToID] bigint NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [DateRequired] datetime NULL,
+    [LabelsVerifiedFlag] int NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0,
+    [ManifestCounter] int NULL DEFAULT 0,
+    [ManifestID] bigint NULL DEFAULT 0,
+    [ManualLabelVerifyFlag] int NULL DEFAULT 0,
+    [OrderDate] datetime NULL,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [PrintAscendingFlag] int NULL DEFAULT 0,
+    [PrintNeededFlag] int NULL DEFAULT 0,
+    [ReceiverID] bigint NULL DEFAULT 0,
+    [ShortLabelVerifyFlag] int NULL DEFAULT 0,
+    [ShortPickFlag] int NULL DEFAULT 0,
+    [SlipNumber] nvarchar(255) NULL,
+    [StatusID] bigint NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [LabelsVerifiedByUserID] bigint NULL DEFAULT 0,
+    [LabelsVerifiedDateTime] datetime NULL
+)
+GO
+
+CREATE TABLE [CustomerOrderChangeLog] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ChangedFieldID] bigint NULL DEFAULT 0,
+    [CustomerOrderID] bigint NULL DEFAULT 0,
+    [DateSent] datetime NULL,
+    [DateUpdated] datetime NULL,
+    [ReasonID] bigint NULL DEFAULT 0,
+    [UserID] bigint NULL DEFAULT 0,
+    [ValueAfter] nvarchar(255) NULL,
+    [ValueBefore] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [CustomerOrderImportExceptions] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CustomerOrderID] bigint NULL DEFAULT 0,
+    [CustomerOrderImportExceptionTypeID] bigint NULL DEFAULT 0,
+    [ErrorMessage] nvarchar(max) NULL,
+    [FileName] nvarchar(255) NULL,
+    [IsExceptionCleared] int NULL DEFAULT 0,
+    [LogWhen] datetime NULL,
+    [RawDataLine] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [PDA_RepickQueue] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CustomerOrderID] bigint NULL DEFAULT 0,
+    [WhenLogged] datetime NULL
+)
+GO
+
+-- Stock orders (receipts): batch lines, answers to receipt questions, photos, import exceptions,
+-- pre-planning. StockOrderBatch, which the pick slip joins, is the stock orders' batch lines.
+CREATE TABLE [StockOrderBatchDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockOrderID] bigint NULL DEFAULT 0,
+    [StockOrderLineID] bigint NULL DEFAULT 0,
+    [QtyOrdered] decimal(18,6) NULL DEFAULT 0,
+    [SOHQtyOrdered] decimal(18,6) NULL DEFAULT 0,
+    [QtyReceived] decimal(18,6) NULL DEFAULT 0,
+    [SOHQtyReceived] decimal(18,6) NULL DEFAULT 0,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [SerialBatch] nvarchar(255) NULL,
+    [Notes] nvarchar(max) NULL,
+    [GradeID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [QtyBackOrder] decimal(18,6) NULL DEFAULT 0,
+    [QtyConfirmed] decimal(18,6) NULL DEFAULT 0,
+    [SOHQtyConfirmed] decimal(18,6) NULL DEFAULT 0,
+    [UnitCost] decimal(18,6) NULL DEFAULT 0,
+    [ScannedFlag] int NULL DEFAULT 0,
+    [PDAQtyReceived] decimal(18,6) NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [IncludeSlipSheet] int NULL DEFAULT 0,
+    [StockNotesID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE VIEW [StockOrderBatch] AS SELECT * FROM [StockOrderBatchDetail]
+GO
+
+CREATE TABLE [StockOrderAnswer] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockOrderID] bigint NULL DEFAULT 0,
+    [StockOrderLineID] bigint NULL DEFAULT 0,
+    [StockOrderBatchDetailID] bigint NULL DEFAULT 0,
+    [QuestionID] bigint NULL DEFAULT 0,
+    [DisplayOrder] int NULL DEFAULT 0,
+    [AnswerTime] datetime NULL,
+    [AnswerType] int NULL DEFAULT 0,
+    [TextAnswer] nvarchar(255) NULL,
+    [NumericAnswer] decimal(18,6) NULL DEFAULT 0,
+    [EnteredByID] bigint NULL DEFAULT 0,
+    [EnteredByDate] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [IncorrectAnswer] bit NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StockOrderPhoto] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PDAUID] nvarchar(255) NULL,
+    [StockOrderID] bigint NULL DEFAULT 0,
+    [StockOrderLineID] bigint NULL DEFAULT 0,
+    [FileName] nvarchar(255) NULL,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0,
+    [StockOrderAnswerID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StockOrderImportExceptions] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockOrderID] bigint NULL DEFAULT 0,
+    [IsExceptionCleared] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StockOrderPrePlanning] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockOrderLineID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [Qty] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+-- Purchase orders: batch lines, answers, cost details and their templates, instructions, lab tests,
+-- and the creditor invoices matched to them.
+CREATE TABLE [PurchaseOrderBatchDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PurchaseOrderID] bigint NULL DEFAULT 0,
+    [PurchaseOrderLineID] bigint NULL DEFAULT 0,
+    [QtyOrdered] decimal(18,6) NULL DEFAULT 0,
+    [SOHQtyOrdered] decimal(18,6) NULL DEFAULT 0,
+    [QtyReceived] decimal(18,6) NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [GradeID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [QtyBackOrder] decimal(18,6) NULL DEFAULT 0,
+    [QtyConfirmed] decimal(18,6) NULL DEFAULT 0,
+    [SOHQtyConfirmed] decimal(18,6) NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [UnitCost] decimal(18,6) NULL DEFAULT 0,
+    [PDAQtyReceived] decimal(18,6) NULL DEFAULT 0,
+    [SOHQtyReceived] decimal(18,6) NULL DEFAULT 0,
+    [StockOrderLineID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [StockNotesID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PurchaseOrderAnswer] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PurchaseOrderID] bigint NULL DEFAULT 0,
+    [PurchaseOrderBatchDetailID] bigint NULL DEFAULT 0,
+    [QuestionID] bigint NULL DEFAULT 0,
+    [NumericAnswer] decimal(18,6) NULL DEFAULT 0,
+    [TextAnswer] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [PurchaseOrderCostDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PurchaseOrderID] bigint NULL DEFAULT 0,
+    [PurchaseOrderLineID] bigint NULL DEFAULT 0,
+    [PurchaseCostID] bigint NULL DEFAULT 0,
+    [PurchaseCostMethodID] bigint NULL DEFAULT 0,
+    [CostMethodENum] int NULL DEFAULT 0,
+    [CostLevel] int NULL DEFAULT 0,
+    [CostBasis] decimal(18,6) NULL DEFAULT 0,
+    [Rate1] decimal(18,6) NULL DEFAULT 0,
+    [Rate1IsPercent] int NULL DEFAULT 0,
+    [Rate2Multiply] decimal(18,6) NULL DEFAULT 0,
+    [Rate3Divide] decimal(18,6) NULL DEFAULT 0,
+    [CostResult] decimal(18,6) NULL DEFAULT 0,
+    [Active] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PurchaseOrderCostDetailTemplate] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NULL DEFAULT 0,
+    [SupplierID] bigint NULL DEFAULT 0,
+    [IncotermID] bigint NULL DEFAULT 0,
+    [PurchaseCostID] bigint NULL DEFAULT 0,
+    [Rate1] decimal(18,6) NULL DEFAULT 0,
+    [Rate1IsPercent] int NULL DEFAULT 0,
+    [Rate2Multiply] decimal(18,6) NULL DEFAULT 0,
+    [Rate3Divide] decimal(18,6) NULL DEFAULT 0,
+    [Active] int NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [UpdatedByID] bigint NULL DEFAULT 0,
+    [OrderTypeID] bigint NULL DEFAULT 0,
+    [PackageTypeID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PurchaseOrderInstruction] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [Active] int NULL DEFAULT 0,
+    [Sorting] int NULL DEFAULT 0,
+    [IsDefault] int NULL DEFAULT 0,
+    [Instruction] nvarchar(255) NULL,
+    [CreatedBy] bigint NULL DEFAULT 0,
+    [CreateDate] datetime NULL,
+    [UpdatedBy] bigint NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [IsAutoPrint] int NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [PrintPosition] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PurchaseOrderLabTest] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PurchaseOrderLineID] bigint NULL DEFAULT 0,
+    [TestID] bigint NULL DEFAULT 0,
+    [QtyOrdered] decimal(18,6) NULL DEFAULT 0,
+    [UnitCost] decimal(18,6) NULL DEFAULT 0,
+    [ExtCost] decimal(18,6) NULL DEFAULT 0,
+    [TaxAmount] decimal(18,6) NULL DEFAULT 0,
+    [TaxID] bigint NULL DEFAULT 0,
+    [PurchaseCategoryID] bigint NULL DEFAULT 0,
+    [LineTotal] decimal(18,6) NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [ManualPrice] int NULL DEFAULT 0,
+    [QtyReceived] decimal(18,6) NULL DEFAULT 0,
+    [QtyBackOrder] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_CreditorInvoicePurchaseOrder] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Amount] decimal(18,6) NULL DEFAULT 0,
+    [CreditorInvoiceID] bigint NULL DEFAULT 0,
+    [PurchaseOrderID] bigint NULL DEFAULT 0
+)
+GO
+
+-- Sales orders: quotes and templates (their lines share the order lines' SQL), batch lines, bulk
+-- slip delivery runs, extra charges, import exceptions, line audit, template schedules, point of
+-- sale, cash receipts of sales, employees.
+CREATE TABLE [SalesOrder_Quote] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [FinancialStatusID] bigint NULL DEFAULT 0,
+    [SalesOrderID] bigint NULL DEFAULT 0,
+    [OrderNo] nvarchar(255) NULL,
+    [BackOrderNo] nvarchar(255) NULL,
+    [OrderDate] datetime NULL,
+    [CustomerID] bigint NULL DEFAULT 0,
+    [ProspectID] bigint NULL DEFAULT 0,
+    [EmployeeID] bigint NULL DEFAULT 0,
+    [CustomerReference] nvarchar(255) NULL,
+    [Reference] nvarchar(255) NULL,
+    [CustomerPickupFlag] int NULL DEFAULT 0,
+    [DestinationID] bigint NULL DEFAULT 0,
+    [DestinationManAddress] int NULL DEFAULT 0,
+    [DestinationName] nvarchar(255) NULL,
+    [DestinationAddressID] bigint NULL DEFAULT 0,
+    [DestinationContactName] nvarchar(255) NULL,
+    [DestinationTelephoneNo] nvarchar(255) NULL,
+    [DestinationAreaID] bigint NULL DEFAULT 0,
+    [DeliveryFlag] int NULL DEFAULT 0,
+    [DeliveryDate] datetime NULL,
+    [DeliveryTimeFrom] datetime NULL,
+    [DeliveryTimeTo] datetime NULL,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [DispatchBinID] bigint NULL DEFAULT 0,
+    [OperationalStatusID] bigint NULL DEFAULT 0,
+    [Instructions] nvarchar(max) NULL,
+    [OrderPrinted] int NULL DEFAULT 0,
+    [DespatchDockedPrinted] int NULL DEFAULT 0,
+    [AllowPartialBackorders] int NULL DEFAULT 0,
+    [Operator] nvarchar(255) NULL,
+    [SubTotal] decimal(18,6) NULL DEFAULT 0,
+    [LocalSubTotal] decimal(18,6) NULL DEFAULT 0,
+    [TotalExtraCharges] decimal(18,6) NULL DEFAULT 0,
+    [LocalTotalExtraCharges] decimal(18,6) NULL DEFAULT 0,
+    [Tax] decimal(18,6) NULL DEFAULT 0,
+    [LocalTax] decimal(18,6) NULL DEFAULT 0,
+    [TotalAmount] decimal(18,6) NULL DEFAULT 0,
+    [LocalTotalAmount] decimal(18,6) NULL DEFAULT 0,
+    [ExciseDutyAmount] decimal(18,6) NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0,
+    [ChargeZoneID] bigint NULL DEFAULT 0,
+    [DeliveryRunID] bigint NULL DEFAULT 0,
+    [ConsignmentReference] nvarchar(255) NULL,
+    [DateEntered] datetime NULL,
+    [EnteredByID] bigint NULL DEFAULT 0,
+    [SalesmanID] bigint NULL DEFAULT 0,
+    [SalesAreaID] bigint NULL DEFAULT 0,
+    [TaxExemptFlag] int NULL DEFAULT 0,
+    [TaxExempt] nvarchar(255) NULL,
+    [CarrierID] bigint NULL DEFAULT 0,
+    [IsDirectInvoice] int NULL DEFAULT 0,
+    [IsCreditNote] int NULL DEFAULT 0,
+    [CreditStock] int NULL DEFAULT 0,
+    [CreditInvoiceID] bigint NULL DEFAULT 0,
+    [CreditReasonID] bigint NULL DEFAULT 0,
+    [DespatchDate] datetime NULL,
+    [InvoiceDate] datetime NULL,
+    [TaxTypeID] bigint NULL DEFAULT 0,
+    [DeliveryRequired] int NULL DEFAULT 0,
+    [NumField1] bigint NULL DEFAULT 0,
+    [NumField2] bigint NULL DEFAULT 0,
+    [TextField1] nvarchar(255) NULL,
+    [TextField2] nvarchar(255) NULL,
+    [TextField3] nvarchar(255) NULL,
+    [FlagField1] int NULL DEFAULT 0,
+    [FlagField2] int NULL DEFAULT 0,
+    [SubcontractorID] bigint NULL DEFAULT 0,
+    [TransportModeID] bigint NULL DEFAULT 0,
+    [InvoiceID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SalesOrderLine_Quote] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SalesOrderID] bigint NULL DEFAULT 0,
+    [LineNumber] nvarchar(255) NULL,
+    [LineTypeID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [ProductUOMID] bigint NULL DEFAULT 0,
+    [QtyOrdered] decimal(18,6) NULL DEFAULT 0,
+    [SOHQtyOrdered] decimal(18,6) NULL DEFAULT 0,
+    [QtyShipped] decimal(18,6) NULL DEFAULT 0,
+    [SOHQtyShipped] decimal(18,6) NULL DEFAULT 0,
+    [BackOrderQty] decimal(18,6) NULL DEFAULT 0,
+    [LineCompleted] int NULL DEFAULT 0,
+    [UnitCost] decimal(18,6) NULL DEFAULT 0,
+    [TaxID] bigint NULL DEFAULT 0,
+    [ExciseID] bigint NULL DEFAULT 0,
+    [ExciseUnit] decimal(18,6) NULL DEFAULT 0,
+    [ExciseRate] decimal(18,6) NULL DEFAULT 0,
+    [TaxRate] decimal(18,6) NULL DEFAULT 0,
+    [Tax] decimal(18,6) NULL DEFAULT 0,
+    [LineTotal] decimal(18,6) NULL DEFAULT 0,
+    [LineExtension] decimal(18,6) NULL DEFAULT 0,
+    [LocalLineExtension] decimal(18,6) NULL DEFAULT 0,
+    [Comment] nvarchar(max) NULL,
+    [Tint] nvarchar(255) NULL,
+    [InvoiceLineID] bigint NULL DEFAULT 0,
+    [ConsolidPickingSlipID] bigint NULL DEFAULT 0,
+    [SOHQuantity] decimal(18,6) NULL DEFAULT 0,
+    [DiscPercentage] decimal(18,6) NULL DEFAULT 0,
+    [DiscountAmount] decimal(18,6) NULL DEFAULT 0,
+    [UnitPrice] decimal(18,6) NULL DEFAULT 0,
+    [LocalUnitPrice] decimal(18,6) NULL DEFAULT 0,
+    [DespatchDate] datetime NULL,
+    [ManualPrice] int NULL DEFAULT 0,
+    [CataloguePrice] int NULL DEFAULT 0,
+    [UnitPriceInclTax] decimal(18,6) NULL DEFAULT 0,
+    [ProductDesc] nvarchar(255) NULL,
+    [PromotionPriceID] bigint NULL DEFAULT 0,
+    [KiloPriced] int NULL DEFAULT 0,
+    [TotalWeightEntered] int NULL DEFAULT 0,
+    [PricingEffectiveID] bigint NULL DEFAULT 0,
+    [OnCostFreight] decimal(18,6) NULL DEFAULT 0,
+    [TotalWeight] decimal(18,6) NULL DEFAULT 0,
+    [TotalVolume] decimal(18,6) NULL DEFAULT 0,
+    [ManualCost] int NULL DEFAULT 0,
+    [UnitPriceDiscPerc] decimal(18,6) NULL DEFAULT 0,
+    [SystemPrice] decimal(18,6) NULL DEFAULT 0,
+    [PromoDiscValue] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SalesOrder_Template] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [OrderNo] nvarchar(255) NULL,
+    [CustomerID] bigint NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [IsCreditNote] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SalesOrderLine_Template] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SalesOrderID] bigint NULL DEFAULT 0,
+    [LineNumber] nvarchar(255) NULL,
+    [LineTypeID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [ProductUOMID] bigint NULL DEFAULT 0,
+    [QtyOrdered] decimal(18,6) NULL DEFAULT 0,
+    [SOHQtyOrdered] decimal(18,6) NULL DEFAULT 0,
+    [QtyShipped] decimal(18,6) NULL DEFAULT 0,
+    [SOHQtyShipped] decimal(18,6) NULL DEFAULT 0,
+    [BackOrderQty] decimal(18,6) NULL DEFAULT 0,
+    [LineCompleted] int NULL DEFAULT 0,
+    [UnitCost] decimal(18,6) NULL DEFAULT 0,
+    [TaxID] bigint NULL DEFAULT 0,
+    [ExciseID] bigint NULL DEFAULT 0,
+    [ExciseUnit] decimal(18,6) NULL DEFAULT 0,
+    [ExciseRate] decimal(18,6) NULL DEFAULT 0,
+    [TaxRate] decimal(18,6) NULL DEFAULT 0,
+    [Tax] decimal(18,6) NULL DEFAULT 0,
+    [LineTotal] decimal(18,6) NULL DEFAULT 0,
+    [LineExtension] decimal(18,6) NULL DEFAULT 0,
+    [LocalLineExtension] decimal(18,6) NULL DEFAULT 0,
+    [Comment] nvarchar(max) NULL,
+    [Tint] nvarchar(255) NULL,
+    [InvoiceLineID] bigint NULL DEFAULT 0,
+    [ConsolidPickingSlipID] bigint NULL DEFAULT 0,
+    [SOHQuantity] decimal(18,6) NULL DEFAULT 0,
+    [DiscPercentage] decimal(18,6) NULL DEFAULT 0,
+    [DiscountAmount] decimal(18,6) NULL DEFAULT 0,
+    [UnitPrice] decimal(18,6) NULL DEFAULT 0,
+    [LocalUnitPrice] decimal(18,6) NULL DEFAULT 0,
+    [DespatchDate] datetime NULL,
+    [ManualPrice] int NULL DEFAULT 0,
+    [CataloguePrice] int NULL DEFAULT 0,
+    [UnitPriceInclTax] decimal(18,6) NULL DEFAULT 0,
+    [ProductDesc] nvarchar(255) NULL,
+    [PromotionPriceID] bigint NULL DEFAULT 0,
+    [KiloPriced] int NULL DEFAULT 0,
+    [TotalWeightEntered] int NULL DEFAULT 0,
+    [PricingEffectiveID] bigint NULL DEFAULT 0,
+    [OnCostFreight] decimal(18,6) NULL DEFAULT 0,
+    [TotalWeight] decimal(18,6) NULL DEFAULT 0,
+    [TotalVolume] decimal(18,6) NULL DEFAULT 0,
+    [ManualCost] int NULL DEFAULT 0,
+    [UnitPriceDiscPerc] decimal(18,6) NULL DEFAULT 0,
+    [SystemPrice] decimal(18,6) NULL DEFAULT 0,
+    [PromoDiscValue] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SalesOrderTemplateSchedule] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SalesOrderTemplateID] bigint NULL DEFAULT 0,
+    [StartDate] datetime NULL,
+    [FrequencyWeeks] int NULL DEFAULT 0,
+    [Active] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SalesOrderTemplateScheduleDays] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SalesOrderTemplateScheduleID] bigint NULL DEFAULT 0,
+    [DayOfWeekEnum] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SalesOrderBatchDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SalesOrderID] bigint NULL DEFAULT 0,
+    [SalesOrderLineID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [SerialBatchID] bigint NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [QtyOrdered] decimal(18,6) NULL DEFAULT 0,
+    [QtyShipped] decimal(18,6) NULL DEFAULT 0,
+    [UseByDate] datetime NULL,
+    [GradeID] bigint NULL DEFAULT 0,
+    [MfgDate] datetime NULL,
+    [ProdWHBatchBinID] bigint NULL DEFAULT 0,
+    [SOHQtyOrdered] decimal(18,6) NULL DEFAULT 0,
+    [SOHQtyShipped] decimal(18,6) NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [QtyPicked] decimal(18,6) NULL DEFAULT 0,
+    [PickedFlag] int NULL DEFAULT 0,
+    [ScannedFlag] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SalesOrderBulkSlipDelivRun] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SalesOrderBulkSlipID] bigint NULL DEFAULT 0,
+    [DeliveryRunID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SalesOrderExtraCharge] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Tax] decimal(18,6) NULL DEFAULT 0,
+    [ChargeTotal] decimal(18,6) NULL DEFAULT 0,
+    [DiscAmount] decimal(18,6) NULL DEFAULT 0,
+    [ChargeID] bigint NULL DEFAULT 0,
+    [ChargeTaxID] bigint NULL DEFAULT 0,
+    [SalesOrderID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SalesOrderExtraCharge_Quote] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Tax] decimal(18,6) NULL DEFAULT 0,
+    [ChargeTotal] decimal(18,6) NULL DEFAULT 0,
+    [DiscAmount] decimal(18,6) NULL DEFAULT 0,
+    [ChargeID] bigint NULL DEFAULT 0,
+    [ChargeTaxID] bigint NULL DEFAULT 0,
+    [SalesOrderID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SalesOrderImportExceptions] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SalesOrderID] bigint NULL DEFAULT 0,
+    [RawDataLine] nvarchar(max) NULL,
+    [ErrorMessage] nvarchar(max) NULL,
+    [FileName] nvarchar(255) NULL,
+    [SalesOrderImportExceptionTypeID] bigint NULL DEFAULT 0,
+    [LogWhen] datetime NULL,
+    [IsExceptionCleared] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SalesOrderLineAudit] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [OrderLineID] bigint NULL DEFAULT 0,
+    [DateChange] datetime NULL,
+    [PreviousPrice] decimal(18,6) NULL DEFAULT 0,
+    [NewPrice] decimal(18,6) NULL DEFAULT 0,
+    [PreviousOrdered] decimal(18,6) NULL DEFAULT 0,
+    [OrderedQty] decimal(18,6) NULL DEFAULT 0,
+    [PrevUOMID] bigint NULL DEFAULT 0,
+    [UOMID] bigint NULL DEFAULT 0,
+    [PrevDiscountPrec] decimal(18,6) NULL DEFAULT 0,
+    [DiscountPerc] decimal(18,6) NULL DEFAULT 0,
+    [UserID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [POSDataBinding] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ReferencePropertyName] nvarchar(255) NULL,
+    [BindingDataSource] nvarchar(255) NULL,
+    [BindingMember] nvarchar(255) NULL,
+    [LastUpdated] datetime NULL,
+    [State] int NULL DEFAULT 0,
+    [FullDescription] nvarchar(255) NULL,
+    [ReferenceTypeID] int NULL DEFAULT 0,
+    [ReferenceID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [POSParkedSalesOrder] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [EmployeeID] int NULL DEFAULT 0,
+    [SalesOrderID] int NULL DEFAULT 0,
+    [ParkedDateTime] datetime NULL,
+    [MachineName] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [POSProduct] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ReferenceTypeID] int NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [Name] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [SQLFilter] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [POSProductGroup] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [POSProductID] bigint NULL DEFAULT 0,
+    [POSGroupID] bigint NULL DEFAULT 0,
+    [Name] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [FMS_CashReceiptsHeader] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AfterpayOrderNo] nvarchar(255) NULL,
+    [AutoCalculateFlag] int NULL DEFAULT 0,
+    [BankAccountID] bigint NULL DEFAULT 0,
+    [BatchReferenceNo] nvarchar(255) NULL,
+    [ChangeGiven] decimal(18,6) NULL DEFAULT 0,
+    [CreatedDate] datetime NULL,
+    [CreditCardExpiryDate] datetime NULL,
+    [CreditCardNameOnCard] nvarchar(255) NULL,
+    [CreditCardNo] nvarchar(255) NULL,
+    [CreditCardTypeID] bigint NULL DEFAULT 0,
+    [CurrencyID] bigint NULL DEFAULT 0,
+    [CustomerID] bigint NULL DEFAULT 0,
+    [DDChequeBank] nvarchar(255) NULL,
+    [DDChequeBSB_Branch] nvarchar(255) NULL,
+    [DDChequeReferenceNo] nvarchar(255) NULL,
+    [DDPayeeName] nvarchar(255) NULL,
+    [ExchangeRate] decimal(18,6) NULL DEFAULT 0,
+    [FolioNo] nvarchar(255) NULL,
+    [GLPeriodID] bigint NULL DEFAULT 0,
+    [IsDistributed] int NULL DEFAULT 0,
+    [IsPercentageDiscount] int NULL DEFAULT 0,
+    [ParentFlag] int NULL DEFAULT 0,
+    [PaymentMethodID] bigint NULL DEFAULT 0,
+    [PaymentReference] nvarchar(255) NULL,
+    [ProFormaInvoiceID] bigint NULL DEFAULT 0,
+    [ReceiptDate] datetime NULL,
+    [ReceiptNo] nvarchar(255) NULL,
+    [ReconciliatedFlag] int NULL DEFAULT 0,
+    [SettlementDiscount] decimal(18,6) NULL DEFAULT 0,
+    [StatusID] bigint NULL DEFAULT 0,
+    [TotalAmount] decimal(18,6) NULL DEFAULT 0,
+    [UnAllocatedAdjustment] decimal(18,6) NULL DEFAULT 0,
+    [UnAllocatedCash] decimal(18,6) NULL DEFAULT 0,
+    [UnAllocatedDiscount] decimal(18,6) NULL DEFAULT 0,
+    [VoucherID] bigint NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [BankDepositID] bigint NULL DEFAULT 0,
+    [GUID] nvarchar(50) NULL
+)
+GO
+
+CREATE TABLE [Employee] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [EmployeeNo] nvarchar(255) NULL,
+    [Name] nvarchar(255) NULL,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0,
+    [Active] int NULL DEFAULT 0,
+    [IsCounterStaff] int NULL DEFAULT 0,
+    [CardNumber] nvarchar(255) NULL,
+    [SalesmanID] bigint NULL DEFAULT 0,
+    [EmployeeTypeID] bigint NULL DEFAULT 0,
+    [AddressID] bigint NULL DEFAULT 0,
+    [PricingDebtorID] bigint NULL DEFAULT 0,
+    [MaxDiscount] decimal(18,6) NULL DEFAULT 0,
+    [DefaultWarehouseID] bigint NULL DEFAULT 0,
+    [DefaultDepotID] bigint NULL DEFAULT 0
+)
+GO
+
+-- Stock movements, regrades, re-orders, stocktakes and record transfers.
+CREATE TABLE [StockMovement] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockMovementNo] nvarchar(255) NULL,
+    [StockMovementDate] datetime NULL,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [FromWarehouseID] bigint NULL DEFAULT 0,
+    [ToWarehouseID] bigint NULL DEFAULT 0,
+    [CreatedDateTime] datetime NULL,
+    [UserID] bigint NULL DEFAULT 0,
+    [StatusID] bigint NULL DEFAULT 0,
+    [Reference] nvarchar(255) NULL,
+    [Notes] nvarchar(max) NULL,
+    [LastUpdated] datetime NULL,
+    [FromWhsAreaID] bigint NULL DEFAULT 0,
+    [FromWorkCentreID] bigint NULL DEFAULT 0,
+    [ToWhsAreaID] bigint NULL DEFAULT 0,
+    [ToWorkCentreID] bigint NULL DEFAULT 0,
+    [AssignedToID] bigint NULL DEFAULT 0,
+    [ReplenishMethodID] bigint NULL DEFAULT 0,
+    [ProdReportGroupID] bigint NULL DEFAULT 0,
+    [StockMovementType] int NULL DEFAULT 0,
+    [KitProductID] bigint NULL DEFAULT 0,
+    [KitBinLocationID] bigint NULL DEFAULT 0,
+    [KitQuantity] decimal(18,6) NULL DEFAULT 0,
+    [ConvertProduct] int NULL DEFAULT 0,
+    [MfgDate] datetime NULL,
+    [SellPrice] decimal(18,6) NULL DEFAULT 0,
+    [ActualMovementDate] datetime NULL,
+    [PriorityOption] int NULL DEFAULT 0,
+    [IsReplenishmentFlag] int NULL DEFAULT 0,
+    [AllowMoveFromPackagesFlag] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StockMovementLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NULL DEFAULT 0,
+    [UOMID] bigint NULL DEFAULT 0,
+    [TransferQty] decimal(18,6) NULL DEFAULT 0,
+    [SOHQuantity] decimal(18,6) NULL DEFAULT 0,
+    [StockMovementID] bigint NULL DEFAULT 0,
+    [ToProductID] bigint NULL DEFAULT 0,
+    [ProductCost] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StockMovementBatchDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockMovementLineID] bigint NULL DEFAULT 0,
+    [StockMovementID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [GradeID] bigint NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [MfgDate] datetime NULL,
+    [UseByDate] datetime NULL,
+    [TransferQty] decimal(18,6) NULL DEFAULT 0,
+    [SOHQuantity] decimal(18,6) NULL DEFAULT 0,
+    [FromProdWHBatchBinID] bigint NULL DEFAULT 0,
+    [ToBinLocationID] bigint NULL DEFAULT 0,
+    [NewGradeID] bigint NULL DEFAULT 0,
+    [RegradeReasonID] bigint NULL DEFAULT 0,
+    [ManualReason] nvarchar(255) NULL,
+    [ToProductID] bigint NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [FromSOHQtyPicked] decimal(18,6) NULL DEFAULT 0,
+    [ToSOHQtyPutAway] decimal(18,6) NULL DEFAULT 0,
+    [SOHQtyReserved] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StockRegradeLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [RegradeID] bigint NULL DEFAULT 0,
+    [LineNumber] int NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [MfgDate] datetime NULL,
+    [UseByDate] datetime NULL,
+    [Serial_Batch] nvarchar(255) NULL,
+    [OldGradeID] bigint NULL DEFAULT 0,
+    [SOHQty] decimal(18,6) NULL DEFAULT 0,
+    [NewGradeID] bigint NULL DEFAULT 0,
+    [SOHRegradeQty] decimal(18,6) NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [StockNotesID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StockReOrderWarehouse] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockReOrderID] bigint NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StockReOrderLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockReOrderID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [ProductUOMID] bigint NULL DEFAULT 0,
+    [OrderQty] decimal(18,6) NULL DEFAULT 0,
+    [SupplierID] bigint NULL DEFAULT 0,
+    [CostPrice] decimal(18,6) NULL DEFAULT 0,
+    [PurchaseUOMID] bigint NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [ManuallyAddedLine] int NULL DEFAULT 0,
+    [StorageUOMID] bigint NULL DEFAULT 0,
+    [SOHQty] decimal(18,6) NULL DEFAULT 0,
+    [InTransitQty] decimal(18,6) NULL DEFAULT 0,
+    [CommittedQty] decimal(18,6) NULL DEFAULT 0,
+    [OnOrderQty] decimal(18,6) NULL DEFAULT 0,
+    [MinStockLevel] decimal(18,6) NULL DEFAULT 0,
+    [MaxStockLevel] decimal(18,6) NULL DEFAULT 0,
+    [CalcReorder] decimal(18,6) NULL DEFAULT 0,
+    [StorageConversion] decimal(18,6) NULL DEFAULT 0,
+    [StorageQty] decimal(18,6) NULL DEFAULT 0,
+    [SourceSOHQty] decimal(18,6) NULL DEFAULT 0,
+    [SourceAvailQty] decimal(18,6) NULL DEFAULT 0,
+    [OrdersOnTheWay] decimal(18,6) NULL DEFAULT 0,
+    [WIPQty] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StockReOrderDocuments] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockReOrderID] bigint NULL DEFAULT 0,
+    [DocumentID] bigint NULL DEFAULT 0,
+    [DocumentTypeID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StocktakeAccessRating] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AccessRatingID] bigint NULL DEFAULT 0,
+    [StocktakeID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StocktakeDepartment] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StocktakeID] int NULL DEFAULT 0,
+    [DepartmentID] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StocktakeProduct] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StocktakeID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StocktakeLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StocktakeID] bigint NULL DEFAULT 0,
+    [WHBatchBinID] bigint NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [GradeID] bigint NULL DEFAULT 0,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [Serial_Batch] nvarchar(255) NULL,
+    [SOHQty] decimal(18,6) NULL DEFAULT 0,
+    [CountQty] decimal(18,6) NULL DEFAULT 0,
+    [PageNo] bigint NULL DEFAULT 0,
+    [LineNo] bigint NULL DEFAULT 0,
+    [LineNotes] nvarchar(max) NULL,
+    [JobID] bigint NULL DEFAULT 0,
+    [BatchCardID] bigint NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [PreCounted] int NULL DEFAULT 0,
+    [WIPQty] decimal(18,6) NULL DEFAULT 0,
+    [ManualReason] nvarchar(255) NULL,
+    [ReasonID] bigint NULL DEFAULT 0,
+    [ProductCost] decimal(18,6) NULL DEFAULT 0,
+    [StockNotesID] nvarchar(255) NULL,
+    [AssignedToID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StocktakeLineCount] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StocktakeID] bigint NULL DEFAULT 0,
+    [StocktakeLineID] bigint NULL DEFAULT 0,
+    [CountQty] decimal(18,6) NULL DEFAULT 0,
+    [EnteredByID] bigint NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [UOMID] bigint NULL DEFAULT 0,
+    [EnteredQty] decimal(18,6) NULL DEFAULT 0,
+    [LocationID] bigint NULL DEFAULT 0,
+    [Reference] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [StocktakeWIPAffected] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StocktakeID] bigint NULL DEFAULT 0,
+    [StocktakeLineID] bigint NULL DEFAULT 0,
+    [BatchCardID] bigint NULL DEFAULT 0,
+    [JobID] bigint NULL DEFAULT 0,
+    [AlterQty] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [RMS_Transfers] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [RecordID] bigint NULL DEFAULT 0,
+    [OldWarehouseID] bigint NULL DEFAULT 0,
+    [NewWarehouseID] bigint NULL DEFAULT 0,
+    [OldLocationID] bigint NULL DEFAULT 0,
+    [NewLocationID] bigint NULL DEFAULT 0,
+    [TransferDate] datetime NULL,
+    [CompletionDate] datetime NULL,
+    [UserID] bigint NULL DEFAULT 0,
+    [Status] int NULL DEFAULT 0,
+    [CurStatusID] bigint NULL DEFAULT 0,
+    [PrevStatusID] bigint NULL DEFAULT 0,
+    [Descendants] int NULL DEFAULT 0,
+    [Details] nvarchar(max) NULL,
+    [ParentTfrID] bigint NULL DEFAULT 0,
+    [EmployeeID] bigint NULL DEFAULT 0
+)
+GO
+
+-- Put-away and picking: put-aways, manufacturing pick jobs, parts used and colours of jobs,
+-- production line groups, master batches; asset products.
+CREATE TABLE [WMS_PutAway] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PutAwayNo] nvarchar(255) NULL,
+    [PutAwayDate] datetime NULL,
+    [StatusID] bigint NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [ProductGroupID] bigint NULL DEFAULT 0,
+    [MfgJobID] bigint NULL DEFAULT 0,
+    [BatchCardID] bigint NULL DEFAULT 0,
+    [StockOrderID] bigint NULL DEFAULT 0,
+    [PurchaseOrderID] bigint NULL DEFAULT 0,
+    [SystemType] int NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0,
+    [DateEntered] datetime NULL,
+    [EnteredByID] bigint NULL DEFAULT 0,
+    [Instructions] nvarchar(max) NULL,
+    [PrintedFlag] int NULL DEFAULT 0,
+    [AssignedToID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_PutAwayLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NULL DEFAULT 0,
+    [UOMID] bigint NULL DEFAULT 0,
+    [StockQty] decimal(18,6) NULL DEFAULT 0,
+    [PickedQty] decimal(18,6) NULL DEFAULT 0,
+    [PutAwayID] bigint NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_PutAwayBatchBin] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PutAwayID] bigint NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [GradeID] bigint NULL DEFAULT 0,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [SerialBatch] nvarchar(255) NULL,
+    [StockQty] decimal(18,6) NULL DEFAULT 0,
+    [PickedQty] decimal(18,6) NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [UOMID] bigint NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [MixName] nvarchar(255) NULL,
+    [IssueNo] int NULL DEFAULT 0,
+    [StockNotesID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MFG_PickJob] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [JobID] bigint NULL DEFAULT 0,
+    [PickDate] datetime NULL,
+    [EnteredByID] bigint NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [StatusID] bigint NULL DEFAULT 0,
+    [PickQty] decimal(18,6) NULL DEFAULT 0,
+    [PickNumber] nvarchar(255) NULL,
+    [Notes] nvarchar(max) NULL,
+    [OutstandingFlag] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MFG_PickJobLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [LineNumber] nvarchar(255) NULL,
+    [PickJobID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [ProductUOMID] bigint NULL DEFAULT 0,
+    [Quantity] decimal(18,6) NULL DEFAULT 0,
+    [SOHQuantity] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MFG_PickJobBatchBin] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PickJobID] bigint NULL DEFAULT 0,
+    [PickJobLineID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [GradeID] bigint NULL DEFAULT 0,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [SerialBatch] nvarchar(255) NULL,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [Quantity] decimal(18,6) NULL DEFAULT 0,
+    [SOHQuantity] decimal(18,6) NULL DEFAULT 0,
+    [ProdWHBatchBinID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MFG_JobPartsUsed] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [JobID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [UOMID] bigint NULL DEFAULT 0,
+    [GradeID] bigint NULL DEFAULT 0,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [PickedQty] decimal(18,6) NULL DEFAULT 0,
+    [UsedQty] decimal(18,6) NULL DEFAULT 0,
+    [WorkCentreID] bigint NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [MFG_JobProductColour] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [JobID] bigint NULL DEFAULT 0,
+    [ProductColourObjectID] bigint NULL DEFAULT 0,
+    [ProductMaterialID] bigint NULL DEFAULT 0,
+    [IsAllMaterials] int NULL DEFAULT 0,
+    [ProductColourID] bigint NULL DEFAULT 0,
+    [AutoSubstituteOnChangeOfColour] int NULL DEFAULT 0,
+    [Active] int NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MFG_ProductionLineGroup] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductGroupID] bigint NULL DEFAULT 0,
+    [ProductionLineID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [VALLATRO_MasterBatch] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BatchNumber] nvarchar(255) NULL,
+    [DoNotSchedule] int NULL DEFAULT 0,
+    [EnteredByID] bigint NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [FMWorkCentreID] bigint NULL DEFAULT 0,
+    [FormulaID] bigint NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [ProcedureID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [Quantity] decimal(18,6) NULL DEFAULT 0,
+    [SalesOrderLineID] bigint NULL DEFAULT 0,
+    [ScheduleDueDate] datetime NULL,
+    [ScheduleStartDate] datetime NULL,
+    [StatusID] bigint NULL DEFAULT 0,
+    [TopMostMasterBatchID] bigint NULL DEFAULT 0,
+    [UOMID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [AMS_Product] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CategoryID] bigint NULL DEFAULT 0,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [Manufacturer] nvarchar(255) NULL,
+    [Brand] nvarchar(255) NULL,
+    [Model] nvarchar(255) NULL,
+    [BookDeprMethodID] bigint NULL DEFAULT 0,
+    [BookDeprRate] decimal(18,6) NULL DEFAULT 0,
+    [BookDeprYears] decimal(18,6) NULL DEFAULT 0,
+    [TaxDeprMethodID] bigint NULL DEFAULT 0,
+    [TaxDeprRate] decimal(18,6) NULL DEFAULT 0,
+    [TaxDeprYears] decimal(18,6) NULL DEFAULT 0,
+    [TaxSameAsBook] int NULL DEFAULT 0,
+    [Active] int NULL DEFAULT 0,
+    [GLAccountID] bigint NULL DEFAULT 0,
+    [SupplierID] bigint NULL DEFAULT 0,
+    [CreatedDate] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [AMS_Product_ML] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AMS_ProductID] bigint NULL DEFAULT 0,
+    [LanguageID] bigint NULL DEFAULT 0,
+    [Code] nvarchar(50) NULL,
+    [Description] nvarchar(255) NULL,
+    [Manufacturer] nvarchar(255) NULL,
+    [Brand] nvarchar(255) NULL,
+    [Model] nvarchar(255) NULL
+)
+GO
+
+-- What the PDAs hand the server (picks, receipts, movements, purchase orders, photos, label
+-- checks); the server queue processes and deletes them.
+CREATE TABLE [ServerCustomerOrderPick] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CustomerOrderID] bigint NULL DEFAULT 0,
+    [DispatchBinID] bigint NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [ServerCustomerOrderPickBatches] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CustomerOrderID] bigint NULL DEFAULT 0,
+    [CustomerOrderLineID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [StockBinLocationID] bigint NULL DEFAULT 0,
+    [GradeID] bigint NULL DEFAULT 0,
+    [NotesID] bigint NULL DEFAULT 0,
+    [StockNotes] nvarchar(max) NULL,
+    [QtyOrdered] decimal(18,6) NULL DEFAULT 0,
+    [QtyPicked] decimal(18,6) NULL DEFAULT 0,
+    [QtyShipped] decimal(18,6) NULL DEFAULT 0,
+    [PickedFlag] int NULL DEFAULT 0,
+    [CreateSerial] int NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [ScannedFlag] int NULL DEFAULT 0,
+    [PickUOMPickedQty] decimal(18,6) NULL DEFAULT 0,
+    [PickUOMShippedQty] decimal(18,6) NULL DEFAULT 0,
+    [PickProdAltUOMID] bigint NULL DEFAULT 0,
+    [LabelPrintCount] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerCustomerOrderPickCharges] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CustomerOrderID] bigint NULL DEFAULT 0,
+    [ChargeID] bigint NULL DEFAULT 0,
+    [ChargeQuantity] decimal(18,6) NULL DEFAULT 0,
+    [ChargeUOMID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerCustomerOrderPickShipment] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CustomerOrderID] bigint NULL DEFAULT 0,
+    [Qty] int NULL DEFAULT 0,
+    [PackageTypeID] bigint NULL DEFAULT 0,
+    [Weight] decimal(18,6) NULL DEFAULT 0,
+    [Length] decimal(18,6) NULL DEFAULT 0,
+    [Width] decimal(18,6) NULL DEFAULT 0,
+    [Height] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerCustomerOrderPickTraceOut] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CustomerOrderID] bigint NULL DEFAULT 0,
+    [CustomerOrderLineID] bigint NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [GradeID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [AuthorisedUserID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerCustomerOrderBulkPick] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BulkPickSlipID] bigint NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [DispatchBinID] bigint NULL DEFAULT 0,
+    [ShortPickFlag] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerCustomerOrderBulkPickBatches] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BulkPickSlipID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [ProductUOMID] bigint NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [GradeID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [StockBinLocationID] bigint NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [QtyPicked] decimal(18,6) NULL DEFAULT 0,
+    [QtyShipped] decimal(18,6) NULL DEFAULT 0,
+    [PickedFlag] int NULL DEFAULT 0,
+    [CrossDockFlag] int NULL DEFAULT 0,
+    [CNItemLineID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerSalesOrderBulkPick] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BulkPickSlipID] bigint NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [DispatchBinID] bigint NULL DEFAULT 0,
+    [ShortPickFlag] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerSalesOrderBulkPickBatches] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BoxNumber] int NULL DEFAULT 0,
+    [BulkPickSlipID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [GradeID] bigint NULL DEFAULT 0,
+    [QtyShipped] decimal(18,6) NULL DEFAULT 0,
+    [QtyPicked] decimal(18,6) NULL DEFAULT 0,
+    [PickedFlag] int NULL DEFAULT 0,
+    [ProductUOMID] bigint NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerStockMovementPick] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockMovementID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerStockMovementPickBatches] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockMovementID] bigint NULL DEFAULT 0,
+    [StockMovementLineID] bigint NULL DEFAULT 0,
+    [FromProdWHBatchBinID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [GradeID] bigint NULL DEFAULT 0,
+    [NewGradeID] bigint NULL DEFAULT 0,
+    [SOHQuantity] decimal(18,6) NULL DEFAULT 0,
+    [ToBinLocationID] bigint NULL DEFAULT 0,
+    [TransferQty] decimal(18,6) NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [FromSOHQtyPicked] decimal(18,6) NULL DEFAULT 0,
+    [ToSOHQtyPutAway] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerStockOrderReceipt] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockOrderID] bigint NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [IsNew] int NULL DEFAULT 0,
+    [Reference] nvarchar(255) NULL,
+    [CustomerReference] nvarchar(255) NULL,
+    [Instructions] nvarchar(max) NULL,
+    [DeliveryDocketNo] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [ServerStockOrderReceiptBatches] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockOrderID] bigint NULL DEFAULT 0,
+    [StockOrderLineID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [QtyOrdered] decimal(18,6) NULL DEFAULT 0,
+    [QtyReceived] decimal(18,6) NULL DEFAULT 0,
+    [UOMID] bigint NULL DEFAULT 0,
+    [GradeID] bigint NULL DEFAULT 0,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [ScannedFlag] int NULL DEFAULT 0,
+    [PDAStockOrderBatchDetailID] bigint NULL DEFAULT 0,
+    [StockNotesID] bigint NULL DEFAULT 0,
+    [StockNotes] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [ServerStockOrderReceiptCharges] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockOrderID] bigint NULL DEFAULT 0,
+    [ChargeID] bigint NULL DEFAULT 0,
+    [ChargeQuantity] decimal(18,6) NULL DEFAULT 0,
+    [ChargeUOMID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerStockOrderReceiptPackages] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockOrderID] bigint NULL DEFAULT 0,
+    [PackageNumberID] bigint NULL DEFAULT 0,
+    [Barcode] nvarchar(255) NULL,
+    [PalletNo] nvarchar(255) NULL,
+    [PackageTypeID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [Slipsheet] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerStockOrderAnswer] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockOrderID] bigint NULL DEFAULT 0,
+    [StockOrderLineID] bigint NULL DEFAULT 0,
+    [StockOrderBatchDetailID] bigint NULL DEFAULT 0,
+    [QuestionID] bigint NULL DEFAULT 0,
+    [DisplayOrder] int NULL DEFAULT 0,
+    [AnswerTime] datetime NULL,
+    [AnswerType] int NULL DEFAULT 0,
+    [TextAnswer] nvarchar(max) NULL,
+    [NumericAnswer] decimal(18,6) NULL DEFAULT 0,
+    [IncorrectAnswer] bit NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [StockNotesID] bigint NULL DEFAULT 0,
+    [EnteredByID] bigint NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerStockOrderPhoto] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PDAUID] nvarchar(255) NULL,
+    [StockOrderID] bigint NULL DEFAULT 0,
+    [StockOrderLineID] bigint NULL DEFAULT 0,
+    [PhotoData] varbinary(max) NULL,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0,
+    [StockOrderAnswerID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerPurchaseOrder] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PurchaseOrderID] bigint NULL DEFAULT 0,
+    [OrderNo] nvarchar(255) NULL,
+    [BackOrderNo] nvarchar(255) NULL,
+    [OrderDate] datetime NULL,
+    [DateWanted] datetime NULL,
+    [AllowBackOrderFlag] int NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [SupplierID] bigint NULL DEFAULT 0,
+    [Reference] nvarchar(255) NULL,
+    [DeliveryDocketNo] nvarchar(255) NULL,
+    [StatusID] bigint NULL DEFAULT 0,
+    [ReceiptDate] datetime NULL,
+    [UserID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerPurchaseOrderBinLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PurchaseOrderID] bigint NULL DEFAULT 0,
+    [PurchaseOrderLineID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [QtyReceived] decimal(18,6) NULL DEFAULT 0,
+    [UOMID] bigint NULL DEFAULT 0,
+    [GradeID] bigint NULL DEFAULT 0,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [BinLocationID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerLabelVerification] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ManifestID] bigint NULL DEFAULT 0,
+    [BulkSlipID] bigint NULL DEFAULT 0,
+    [ShortLabelVerifyFlag] int NULL DEFAULT 0
+)
+GO
 
 -- Finance: invoices, journals, GL
 -- The company's own details, one row (clsCompanyInfo); OperCurrencyID is the operating currency
