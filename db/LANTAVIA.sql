@@ -4160,6 +4160,7 @@ CREATE TABLE [CustomerOrderLine] (
     [LineTotal] decimal(18,6) NOT NULL DEFAULT 0,
     [CustomerPONumber] nvarchar(100) NULL,
     [CustomerProductNumber] nvarchar(100) NULL,
+    [TransactionRequestID] bigint NOT NULL DEFAULT 0,
     [Comment] nvarchar(max) NULL
 )
 GO
