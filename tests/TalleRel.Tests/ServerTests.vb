@@ -21,9 +21,13 @@ Public Class ServerTests
 
     ''' <summary>
     ''' Once: work in the test folder, write Server.dat (one database, this machine) and run the
-    ''' program's Initialise as Main does.
+    ''' program's Initialise as Main does. The other server test classes start with it too.
     ''' </summary>
     Public Sub New()
+        Prepare()
+    End Sub
+
+    Friend Shared Sub Prepare()
         If _bPrepared Then Return
         Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
         For Each sFile As String In {"Log.dat", "LANTAVIA.sqlite", "License.dat"}
@@ -44,20 +48,20 @@ Public Class ServerTests
         _bPrepared = True
     End Sub
 
-    Private Shared Function MainDatabase() As DBConnector.SQLServer
+    Friend Shared Function MainDatabase() As DBConnector.SQLServer
         Dim dbcMain As New DBConnector.SQLServer
         Assert.True(dbcMain.OpenConnection("127.0.0.1", 0, "LANTAVIA", "sa", "sa", ""))
         Return dbcMain
     End Function
 
-    Private Shared Function RowCount(ByVal sSQL As String) As Integer
+    Friend Shared Function RowCount(ByVal sSQL As String) As Integer
         Dim dbcMain As DBConnector.SQLServer = MainDatabase()
         Dim iCount As Integer = dbcMain.GetDataSet(sSQL).Tables(0).Rows.Count
         dbcMain.CloseDatabase()
         Return iCount
     End Function
 
-    Private Shared Function WaitFor(ByVal fnDone As Func(Of Boolean)) As Boolean
+    Friend Shared Function WaitFor(ByVal fnDone As Func(Of Boolean)) As Boolean
         For iCount As Integer = 1 To 100
             If fnDone() Then Return True
             Threading.Thread.Sleep(200)
