@@ -1338,6 +1338,8 @@ CREATE TABLE [PurchaseCredit] (
     [ConsignmentRef] nvarchar(255) NULL,
     [CustomerID] bigint NOT NULL DEFAULT 0,
     [SupplierID] bigint NOT NULL DEFAULT 0,
+    [InvoiceID] bigint NOT NULL DEFAULT 0,
+    [FinancialStatusID] bigint NOT NULL DEFAULT 0,
     [ReceiverAddressID] bigint NOT NULL DEFAULT 0
 )
 GO
@@ -1707,6 +1709,8 @@ CREATE TABLE [Creditor] (
     [PostalAddressID] bigint NOT NULL DEFAULT 0,
     [OperationalAddressID] bigint NOT NULL DEFAULT 0,
     [TermsID] bigint NOT NULL DEFAULT 0,
+    [PaymentTypeID] bigint NOT NULL DEFAULT 0,
+    [CreditorGroupID] bigint NOT NULL DEFAULT 0,
     [CurrentBalance] decimal(18,6) NOT NULL DEFAULT 0
 )
 GO
@@ -1852,6 +1856,7 @@ CREATE TABLE [FMS_DistributionDetail] (
     [GL_LocationID] bigint NOT NULL DEFAULT 0,
     [Amount] decimal(18,6) NOT NULL DEFAULT 0,
     [ExchangeRate] float NOT NULL DEFAULT 0,
+    [JournalLineID] bigint NOT NULL DEFAULT 0,
     [CurrencyID] bigint NOT NULL DEFAULT 0
 )
 GO
@@ -4581,6 +4586,640 @@ INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmInvoiceUpdate_Perio
 GO
 
 
+-- Finance (the rest): invoice lines, sublines, distribution and runs; creditor journals, payments,
+-- cheques and exports; debtor journals; bank deposits and reconciliation; prompt payments; GL
+-- budgets and mappings; BAS, withholding and Thai tax; assets; the debug log. Types as the entity
+-- classes hold them (cls_<Table>), else as the code's SQL writes and reads them.
+CREATE TABLE [AMS_Depreciation] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AssetID] bigint NOT NULL DEFAULT 0,
+    [TranDate] datetime NULL,
+    [DeprDate] datetime NULL,
+    [GLYearID] bigint NOT NULL DEFAULT 0,
+    [GLPeriodID] bigint NOT NULL DEFAULT 0,
+    [BookDepr] float NOT NULL DEFAULT 0,
+    [BookOverride] int NOT NULL DEFAULT 0,
+    [TaxDepr] float NOT NULL DEFAULT 0,
+    [TaxOverride] int NOT NULL DEFAULT 0,
+    [IsDistributed] int NOT NULL DEFAULT 0,
+    [UserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [AMS_Transaction] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AssetID] bigint NOT NULL DEFAULT 0,
+    [TranDate] datetime NULL,
+    [TypeID] bigint NOT NULL DEFAULT 0,
+    [ParentID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [LocationID] bigint NOT NULL DEFAULT 0,
+    [DepartmentID] bigint NOT NULL DEFAULT 0,
+    [GLLocationID] bigint NOT NULL DEFAULT 0,
+    [GLAccountID] bigint NOT NULL DEFAULT 0,
+    [PurchaseDate] datetime NULL,
+    [PurchaseCost] float NOT NULL DEFAULT 0,
+    [ResidualValue] float NOT NULL DEFAULT 0,
+    [BookDeprMethodID] bigint NOT NULL DEFAULT 0,
+    [BookDeprRate] float NOT NULL DEFAULT 0,
+    [BookDeprStartDate] datetime NULL,
+    [BookDeprEndDate] datetime NULL,
+    [BookDeprInitial] float NOT NULL DEFAULT 0,
+    [TaxDeprMethodID] bigint NOT NULL DEFAULT 0,
+    [TaxDeprRate] float NOT NULL DEFAULT 0,
+    [TaxDeprStartDate] datetime NULL,
+    [TaxDeprEndDate] datetime NULL,
+    [TaxDeprInitial] float NOT NULL DEFAULT 0,
+    [UserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [CreditorCommsDetails] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CreditorID] bigint NOT NULL DEFAULT 0,
+    [ExportMailingTypeID] bigint NOT NULL DEFAULT 0,
+    [DeliveryMethodID] bigint NOT NULL DEFAULT 0,
+    [EmailTypeID] bigint NOT NULL DEFAULT 0,
+    [AttachFileFormatTypeID] bigint NOT NULL DEFAULT 0,
+    [TelephoneTypeID] bigint NOT NULL DEFAULT 0,
+    [FaxTypeID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [CreditorGLAccount] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CreditorID] bigint NOT NULL DEFAULT 0,
+    [GLAccountID] bigint NOT NULL DEFAULT 0,
+    [GLLocationID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [DebugLog] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [LogWhen] datetime NULL,
+    [Version] nvarchar(255) NULL,
+    [FilePath] nvarchar(255) NULL,
+    [LineNumber] int NOT NULL DEFAULT 0,
+    [MemberName] nvarchar(255) NULL,
+    [CallStack] nvarchar(max) NULL,
+    [DebugMessage] nvarchar(max) NULL,
+    [MachineName] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [FleetLink] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [FMS_BankDeposit] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DepositNo] nvarchar(255) NULL,
+    [DepositDate] datetime NULL,
+    [BankAccountID] bigint NOT NULL DEFAULT 0,
+    [UserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_BankReconciliation] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [FolioNo] nvarchar(255) NULL,
+    [ReconciliationNo] nvarchar(255) NULL,
+    [StatementNo] nvarchar(255) NULL,
+    [StatementDate] datetime NULL,
+    [OpeningBalance] float NOT NULL DEFAULT 0,
+    [ClosingBalance] float NOT NULL DEFAULT 0,
+    [BankAccountID] bigint NOT NULL DEFAULT 0,
+    [CreatedDate] datetime NULL,
+    [CreatedByUserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUpdatedByUserID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [OpeningDate] datetime NULL,
+    [BankDeposits] float NOT NULL DEFAULT 0,
+    [BankWithdrawals] float NOT NULL DEFAULT 0,
+    [GLAccountID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_BankReconciliation_Detail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BankReconciliationID] bigint NOT NULL DEFAULT 0,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [ReferenceTypeID] bigint NOT NULL DEFAULT 0,
+    [StatementDate] datetime NULL
+)
+GO
+
+CREATE TABLE [FMS_BAS_ManualEntry] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BASPeriodID] bigint NOT NULL DEFAULT 0,
+    [BASCategoryID] bigint NOT NULL DEFAULT 0,
+    [DocTypeID] bigint NOT NULL DEFAULT 0,
+    [DocNo] nvarchar(255) NULL,
+    [DocDate] datetime NULL,
+    [RefCode] nvarchar(255) NULL,
+    [RefName] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [NetAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [GSTAmount] float NOT NULL DEFAULT 0,
+    [GSTFreeAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [GrossAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [CreatedByUserID] bigint NOT NULL DEFAULT 0,
+    [CreatedDate] datetime NULL,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [FMS_CashReceiptsLines] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CashReceiptsHeaderID] bigint NOT NULL DEFAULT 0,
+    [DocRefTypeID] bigint NOT NULL DEFAULT 0,
+    [DocRefID] bigint NOT NULL DEFAULT 0,
+    [AmountPaid] decimal(18,6) NOT NULL DEFAULT 0,
+    [DiscountAllowed] decimal(18,6) NOT NULL DEFAULT 0,
+    [Adjustments] decimal(18,6) NOT NULL DEFAULT 0,
+    [WithholdingTaxAmount] float NOT NULL DEFAULT 0,
+    [GUID] nvarchar(50) NULL
+)
+GO
+
+CREATE TABLE [FMS_ChequeRegister] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ChequeNo] nvarchar(255) NULL,
+    [BankAccountID] bigint NOT NULL DEFAULT 0,
+    [CreditorID] bigint NOT NULL DEFAULT 0,
+    [ChequeDate] datetime NULL,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [Amount] decimal(18,6) NOT NULL DEFAULT 0,
+    [StatusChangedBy] bigint NOT NULL DEFAULT 0,
+    [WrittenBy] bigint NOT NULL DEFAULT 0,
+    [WrittenTxnDate] datetime NULL,
+    [CreatedDate] datetime NULL,
+    [CreatedBy] bigint NOT NULL DEFAULT 0,
+    [ChequeRunID] bigint NOT NULL DEFAULT 0,
+    [ChequeTypeID] bigint NOT NULL DEFAULT 0,
+    [PromptPaymentID] bigint NOT NULL DEFAULT 0,
+    [RemittanceNotPrint] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_CreditorInitialLoad] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Reference] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [FMS_CreditorInvoiceContainer] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CreditorInvoiceID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [ContainerNo] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [FMS_CreditorInvoiceExportHeader] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Export_Number] nvarchar(255) NULL,
+    [Invoice_Type] int NOT NULL DEFAULT 0,
+    [Export_TypeID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_CreditorInvoiceExportLines] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [HeaderID] bigint NOT NULL DEFAULT 0,
+    [CreditorInvID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_CreditorJournal] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [JournalNo] nvarchar(255) NULL,
+    [InvoiceID] bigint NOT NULL DEFAULT 0,
+    [ReasonID] bigint NOT NULL DEFAULT 0,
+    [JournalUpdated] int NOT NULL DEFAULT 0,
+    [IsDistributed] int NOT NULL DEFAULT 0,
+    [CreditorID] bigint NOT NULL DEFAULT 0,
+    [Amount] float NOT NULL DEFAULT 0,
+    [JournalDate] datetime NULL,
+    [DueDate] datetime NULL,
+    [GLPeriodID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [CurrencyID] bigint NOT NULL DEFAULT 0,
+    [ExchangeRate] float NOT NULL DEFAULT 0,
+    [Reference] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [FMS_CreditorJournalDist] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CreditorJournalID] bigint NOT NULL DEFAULT 0,
+    [GL_AccountID] bigint NOT NULL DEFAULT 0,
+    [GL_LocationID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NULL,
+    [Amount] float NOT NULL DEFAULT 0,
+    [ForeignAmount] float NOT NULL DEFAULT 0,
+    [CurrencyID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_CreditorMonthlyMovement] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CreditorID] bigint NOT NULL DEFAULT 0,
+    [GLPeriodID] bigint NOT NULL DEFAULT 0,
+    [MTDInvoices] decimal(18,6) NOT NULL DEFAULT 0,
+    [MTDCredits] decimal(18,6) NOT NULL DEFAULT 0,
+    [MTDPayments] decimal(18,6) NOT NULL DEFAULT 0,
+    [MTDJournals] decimal(18,6) NOT NULL DEFAULT 0,
+    [CurrencyID] bigint NOT NULL DEFAULT 0,
+    [MTDAdjustments] decimal(18,6) NOT NULL DEFAULT 0,
+    [MTDWithholdingTax] decimal(18,6) NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_CreditorPayment_Bulk] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [FolioNo] nvarchar(255) NULL,
+    [PaymentNo] nvarchar(255) NULL,
+    [PaymentDate] datetime NULL,
+    [PaymentsDueUptoDate] datetime NULL,
+    [CreditorGroupID] bigint NOT NULL DEFAULT 0,
+    [CreditorID] bigint NOT NULL DEFAULT 0,
+    [PaymentReference] nvarchar(255) NULL,
+    [TotalAmount] float NOT NULL DEFAULT 0,
+    [DirectDebit_EFT_AccountID] bigint NOT NULL DEFAULT 0,
+    [DirectDebit_Manual_AccountID] bigint NOT NULL DEFAULT 0,
+    [Cheque_Auto_AccountID] bigint NOT NULL DEFAULT 0,
+    [Cheque_Manual_AccountID] bigint NOT NULL DEFAULT 0,
+    [CreditCard_AccountID] bigint NOT NULL DEFAULT 0,
+    [Cash_AccountID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [CreatedBy] bigint NOT NULL DEFAULT 0,
+    [LastUpdatedBy] bigint NOT NULL DEFAULT 0,
+    [ApprovedBy] bigint NOT NULL DEFAULT 0,
+    [CreatedDate] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [ApprovedDate] datetime NULL,
+    [InvoiceDate] datetime NULL
+)
+GO
+
+CREATE TABLE [FMS_CreditorPaymentsHeader] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CreditorID] bigint NOT NULL DEFAULT 0,
+    [PaymentDate] datetime NULL,
+    [PaymentNo] nvarchar(255) NULL,
+    [PaymentReference] nvarchar(255) NULL,
+    [TotalAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [PaymentMethodID] bigint NOT NULL DEFAULT 0,
+    [BulkPaymentID] bigint NOT NULL DEFAULT 0,
+    [ChequeID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_CreditorPaymentsLines] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PaymentReference] nvarchar(255) NULL,
+    [AmountPaid] decimal(18,6) NOT NULL DEFAULT 0,
+    [CreditorPaymentsHeaderID] bigint NOT NULL DEFAULT 0,
+    [DocRefTypeID] bigint NOT NULL DEFAULT 0,
+    [DocRefID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_CreditorYearlyMovement] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CreditorID] bigint NOT NULL DEFAULT 0,
+    [GLYearID] bigint NOT NULL DEFAULT 0,
+    [YTDInvoices] decimal(18,6) NOT NULL DEFAULT 0,
+    [YTDCredits] decimal(18,6) NOT NULL DEFAULT 0,
+    [YTDReceipts] decimal(18,6) NOT NULL DEFAULT 0,
+    [YTDJournals] decimal(18,6) NOT NULL DEFAULT 0,
+    [YTDWithholdingTax] decimal(18,6) NOT NULL DEFAULT 0,
+    [YTDAdjustments] decimal(18,6) NOT NULL DEFAULT 0,
+    [CurrentBalance] decimal(18,6) NOT NULL DEFAULT 0,
+    [CurrencyID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_DebtorJournal] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [JournalNo] nvarchar(255) NULL,
+    [InvoiceID] bigint NOT NULL DEFAULT 0,
+    [ReasonID] bigint NOT NULL DEFAULT 0,
+    [JournalUpdated] bigint NOT NULL DEFAULT 0,
+    [IsDistributed] int NOT NULL DEFAULT 0,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [Amount] float NOT NULL DEFAULT 0,
+    [JournalDate] datetime NULL,
+    [DueDate] datetime NULL,
+    [GLPeriodID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [CurrencyID] bigint NOT NULL DEFAULT 0,
+    [ExchangeRate] float NOT NULL DEFAULT 0,
+    [Reference] nvarchar(255) NULL,
+    [GUID] nvarchar(50) NULL
+)
+GO
+
+CREATE TABLE [FMS_DebtorJournalDist] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DebtorJournalID] bigint NOT NULL DEFAULT 0,
+    [GL_AccountID] bigint NOT NULL DEFAULT 0,
+    [GL_LocationID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NULL,
+    [Amount] float NOT NULL DEFAULT 0,
+    [ForeignAmount] float NOT NULL DEFAULT 0,
+    [CurrencyID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_GL_Budget] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [GLYearID] bigint NOT NULL DEFAULT 0,
+    [GLAccountID] bigint NOT NULL DEFAULT 0,
+    [GLLocationID] bigint NOT NULL DEFAULT 0,
+    [BudgetAmount] decimal(18,6) NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_GL_MappingHeader] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [GLMappingTypeID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_GL_MappingLines] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Extrend_GL_Acct] nvarchar(255) NULL,
+    [Extrend_GL_Loc] nvarchar(255) NULL,
+    [GL_LocationID] bigint NOT NULL DEFAULT 0,
+    [GL_AccountID] bigint NOT NULL DEFAULT 0,
+    [GL_MappingHeaderID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_InvoiceDistribution] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [InvoiceHeaderID] bigint NOT NULL DEFAULT 0,
+    [GL_LocationID] bigint NOT NULL DEFAULT 0,
+    [GL_AccountID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NULL,
+    [Amount] float NOT NULL DEFAULT 0,
+    [ForeignAmount] float NOT NULL DEFAULT 0,
+    [CurrencyID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_InvoiceLines] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [InvoiceHeaderID] bigint NOT NULL DEFAULT 0,
+    [Amount] float NOT NULL DEFAULT 0,
+    [DateField1] datetime NULL,
+    [DateField2] datetime NULL,
+    [FlagField1] int NOT NULL DEFAULT 0,
+    [FlagField2] int NOT NULL DEFAULT 0,
+    [FlagField3] int NOT NULL DEFAULT 0,
+    [LineID] bigint NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [NumField1] bigint NOT NULL DEFAULT 0,
+    [NumField10] float NOT NULL DEFAULT 0,
+    [NumField2] float NOT NULL DEFAULT 0,
+    [NumField3] float NOT NULL DEFAULT 0,
+    [NumField4] float NOT NULL DEFAULT 0,
+    [NumField5] float NOT NULL DEFAULT 0,
+    [NumField6] float NOT NULL DEFAULT 0,
+    [NumField7] float NOT NULL DEFAULT 0,
+    [NumField8] float NOT NULL DEFAULT 0,
+    [NumField9] float NOT NULL DEFAULT 0,
+    [Qty] float NOT NULL DEFAULT 0,
+    [TextField1] nvarchar(255) NULL,
+    [TextField10] nvarchar(255) NULL,
+    [TextField11] nvarchar(255) NULL,
+    [TextField12] nvarchar(255) NULL,
+    [TextField13] nvarchar(255) NULL,
+    [TextField14] nvarchar(255) NULL,
+    [TextField15] nvarchar(255) NULL,
+    [TextField2] nvarchar(255) NULL,
+    [TextField3] nvarchar(255) NULL,
+    [TextField4] nvarchar(255) NULL,
+    [TextField5] nvarchar(255) NULL,
+    [TextField6] nvarchar(255) NULL,
+    [TextField7] nvarchar(255) NULL,
+    [TextField8] nvarchar(255) NULL,
+    [TextField9] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [FMS_InvoiceRun] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [RunNo] nvarchar(255) NULL,
+    [RunTypeID] bigint NOT NULL DEFAULT 0,
+    [RunDate] datetime NULL,
+    [FromDate] datetime NULL,
+    [UpToDate] datetime NULL,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [Invoiced] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_InvoiceSublines] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [InvoiceLineID] bigint NOT NULL DEFAULT 0,
+    [LineID] bigint NOT NULL DEFAULT 0,
+    [TextField1] nvarchar(255) NULL,
+    [TextField2] nvarchar(255) NULL,
+    [TextField3] nvarchar(255) NULL,
+    [TextField4] nvarchar(255) NULL,
+    [TextField5] nvarchar(255) NULL,
+    [NumField1] float NOT NULL DEFAULT 0,
+    [NumField2] float NOT NULL DEFAULT 0,
+    [NumField3] float NOT NULL DEFAULT 0,
+    [NumField4] float NOT NULL DEFAULT 0,
+    [NumField5] float NOT NULL DEFAULT 0,
+    [NumField6] float NOT NULL DEFAULT 0,
+    [NumField7] float NOT NULL DEFAULT 0,
+    [DocumentLineID] bigint NOT NULL DEFAULT 0,
+    [NumField10] float NOT NULL DEFAULT 0,
+    [NumField8] float NOT NULL DEFAULT 0,
+    [NumField9] float NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_PromptPayment] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AddressID] bigint NOT NULL DEFAULT 0,
+    [Amount] float NOT NULL DEFAULT 0,
+    [BankAccountID] bigint NOT NULL DEFAULT 0,
+    [ChequeID] bigint NOT NULL DEFAULT 0,
+    [CompBranch] nvarchar(255) NULL,
+    [GLPeriodID] bigint NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [PayeeName] nvarchar(255) NULL,
+    [PaymentDate] datetime NULL,
+    [PaymentMethodID] bigint NOT NULL DEFAULT 0,
+    [PaymentNo] nvarchar(255) NULL,
+    [PaymentRef] nvarchar(255) NULL,
+    [TaxID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_PromptPaymentDist] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PromptPaymentID] bigint NOT NULL DEFAULT 0,
+    [GL_LocationID] bigint NOT NULL DEFAULT 0,
+    [GL_AccountID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NULL,
+    [Amount] float NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_PromptPaymentLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Reference] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [Amount] float NOT NULL DEFAULT 0,
+    [PromptPaymentID] bigint NOT NULL DEFAULT 0,
+    [InvoiceDate] datetime NULL,
+    [GSTAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [BASCategoryID] bigint NOT NULL DEFAULT 0,
+    [CategoryID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_ReconciliationExtra] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BankAccountID] bigint NOT NULL DEFAULT 0,
+    [TypeID] bigint NOT NULL DEFAULT 0,
+    [TranDate] datetime NULL,
+    [ReconciliatedFlag] int NOT NULL DEFAULT 0,
+    [GLAccountID] bigint NOT NULL DEFAULT 0,
+    [GLLocationID] bigint NOT NULL DEFAULT 0,
+    [Amount] float NOT NULL DEFAULT 0,
+    [TaxAmount] float NOT NULL DEFAULT 0,
+    [TaxRate] float NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NULL,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [GLPeriodID] bigint NOT NULL DEFAULT 0,
+    [DocNumber] nvarchar(255) NULL,
+    [RefCode] nvarchar(255) NULL,
+    [RefName] nvarchar(255) NULL,
+    [ABN] nvarchar(255) NULL,
+    [CompBranch] nvarchar(255) NULL,
+    [BAS_CategoryID] bigint NOT NULL DEFAULT 0,
+    [BasGSTFreeAmount] float NOT NULL DEFAULT 0,
+    [BankReconciliationID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_ReplacementDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [InvoiceID] bigint NOT NULL DEFAULT 0,
+    [OrigInvoiceID] bigint NOT NULL DEFAULT 0,
+    [OrigUpdated] int NOT NULL DEFAULT 0,
+    [ReasonID] bigint NOT NULL DEFAULT 0,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [ReplacementDate] datetime NULL
+)
+GO
+
+CREATE TABLE [FMS_WithholdingTax] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [RefType] int NOT NULL DEFAULT 0,
+    [RefID] bigint NOT NULL DEFAULT 0,
+    [TaxID] bigint NOT NULL DEFAULT 0,
+    [TaxRate] float NOT NULL DEFAULT 0,
+    [WTAmount] float NOT NULL DEFAULT 0,
+    [PaymentAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [InvoiceID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_WithholdingTaxForm] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CompBranch] nvarchar(255) NULL,
+    [PNDTypeID] bigint NOT NULL DEFAULT 0,
+    [TaxID] bigint NOT NULL DEFAULT 0,
+    [WTFormNumber] nvarchar(255) NULL,
+    [RefType] int NOT NULL DEFAULT 0,
+    [RefID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ThaiTax_Detail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [GLPeriodID] bigint NOT NULL DEFAULT 0,
+    [TaxCategory] int NOT NULL DEFAULT 0,
+    [TaxCodeID] bigint NOT NULL DEFAULT 0,
+    [GrossAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [NetAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [TaxAmount] float NOT NULL DEFAULT 0,
+    [Percentage] float NOT NULL DEFAULT 0,
+    [DocTypeID] bigint NOT NULL DEFAULT 0,
+    [DocID] bigint NOT NULL DEFAULT 0,
+    [DocDate] datetime NULL,
+    [RefID] bigint NOT NULL DEFAULT 0,
+    [RefCode] nvarchar(255) NULL,
+    [RefName] nvarchar(255) NULL,
+    [TaxIDCode] nvarchar(255) NULL,
+    [CompBranch] nvarchar(255) NULL,
+    [TxnDate] datetime NULL,
+    [Claimable] int NOT NULL DEFAULT 0,
+    [Individual] int NOT NULL DEFAULT 0,
+    [Overseas] int NOT NULL DEFAULT 0,
+    [PNDType] int NOT NULL DEFAULT 0,
+    [Status] int NOT NULL DEFAULT 0,
+    [ReplDetailID] bigint NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [ThaiTax_ManualEntry] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ManualTaxNo] nvarchar(255) NULL,
+    [GLPeriodID] bigint NOT NULL DEFAULT 0,
+    [TaxCategory] int NOT NULL DEFAULT 0,
+    [TaxCodeID] bigint NOT NULL DEFAULT 0,
+    [GrossAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [NetAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [TaxAmount] float NOT NULL DEFAULT 0,
+    [Percentage] float NOT NULL DEFAULT 0,
+    [TaxFreeAmount] float NOT NULL DEFAULT 0,
+    [TaxFreeCodeID] bigint NOT NULL DEFAULT 0,
+    [DocTypeID] bigint NOT NULL DEFAULT 0,
+    [DocNo] nvarchar(255) NULL,
+    [DocDate] datetime NULL,
+    [RefCode] nvarchar(255) NULL,
+    [RefName] nvarchar(255) NULL,
+    [TaxIDCode] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [WebUserDebtor] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [WebUserID] bigint NOT NULL DEFAULT 0,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [IsDefault] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_ServiceCreditLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [LineTotal] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargeTypeID] bigint NOT NULL DEFAULT 0,
+    [ServiceCreditID] bigint NOT NULL DEFAULT 0
+)
+GO
+
 -- Manufacturing: BOM, jobs, batch cards
 
 CREATE TABLE [MFG_BOM] (
@@ -4764,6 +5403,375 @@ INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BATCH
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BATCH_CARD_STATUS', 'FORCED', 'Forced', 10)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BATCH_CARD_STATUS', 'HOLD', 'Hold', 11)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BATCH_CARD_STATUS', 'SCHEDULE', 'Schedule', 12)
+GO
+
+-- Manufacturing (the rest): job operations, completions, time cards and external movements;
+-- routings and standard comments; chassis and floor plans; QA properties and questions; formula
+-- containers, costs and history; batch plans and batch card staff; employees' other languages.
+CREATE TABLE [Employee_ML] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [EmployeeID] bigint NOT NULL DEFAULT 0,
+    [LanguageID] bigint NOT NULL DEFAULT 0,
+    [EmployeeNo] nvarchar(255) NULL,
+    [Name] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [ManifestLineImportExceptions] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ManifestLineID] bigint NOT NULL DEFAULT 0,
+    [RawDataLine] nvarchar(255) NULL,
+    [ErrorMessage] nvarchar(255) NULL,
+    [FileName] nvarchar(255) NULL,
+    [LogWhen] datetime NULL,
+    [ManifestLineImportExceptionTypeID] bigint NOT NULL DEFAULT 0,
+    [IsExceptionCleared] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MFG_Chassis] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [JobID] bigint NOT NULL DEFAULT 0,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [Notes] nvarchar(max) NULL,
+    [SalesOrderLineID] bigint NOT NULL DEFAULT 0,
+    [PlyColourID] bigint NOT NULL DEFAULT 0,
+    [CushionColourID] bigint NOT NULL DEFAULT 0,
+    [Awning] int NOT NULL DEFAULT 0,
+    [ChassisTypeID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [CreatedBy] bigint NOT NULL DEFAULT 0,
+    [CreatedDate] datetime NULL,
+    [LastUpdatedBy] bigint NOT NULL DEFAULT 0,
+    [LastUpdatedDate] datetime NULL
+)
+GO
+
+CREATE TABLE [MFG_FloorPlan] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [SecondDescription] nvarchar(255) NULL,
+    [Notes] nvarchar(max) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [CreatedBy] bigint NOT NULL DEFAULT 0,
+    [CreatedDate] datetime NULL,
+    [LastUpdatedBy] bigint NOT NULL DEFAULT 0,
+    [LastUpdatedDate] datetime NULL
+)
+GO
+
+CREATE TABLE [MFG_JobCompleteLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CompleteDate] datetime NULL,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [Quantity] float NOT NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [UseByDate] datetime NULL,
+    [BinLocationID] bigint NOT NULL DEFAULT 0,
+    [Comment] nvarchar(max) NULL,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [EmployeeID] bigint NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [JobID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MFG_JobExtMovement] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [JobID] bigint NOT NULL DEFAULT 0,
+    [OperationID] bigint NOT NULL DEFAULT 0,
+    [ReadyQty] float NOT NULL DEFAULT 0,
+    [OffsiteQty] float NOT NULL DEFAULT 0,
+    [ProcessedQty] float NOT NULL DEFAULT 0,
+    [SurplusQty] float NOT NULL DEFAULT 0,
+    [DateRequired] datetime NULL
+)
+GO
+
+CREATE TABLE [MFG_JobOperation] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [OperationNo] int NOT NULL DEFAULT 0,
+    [WorkCentreID] bigint NOT NULL DEFAULT 0,
+    [OperationDesc] nvarchar(255) NULL,
+    [SetupHours] float NOT NULL DEFAULT 0,
+    [FabricationHours] float NOT NULL DEFAULT 0,
+    [ActualSetupHours] float NOT NULL DEFAULT 0,
+    [ActualFabHours] float NOT NULL DEFAULT 0,
+    [JobID] bigint NOT NULL DEFAULT 0,
+    [BOMNodeID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [Quantity] float NOT NULL DEFAULT 0,
+    [ProductDesc] nvarchar(255) NULL,
+    [RoutingOpID] bigint NOT NULL DEFAULT 0,
+    [ProcessUnitCost] float NOT NULL DEFAULT 0,
+    [ProcessTotalCost] float NOT NULL DEFAULT 0,
+    [StartDate] datetime NULL,
+    [EndDate] datetime NULL,
+    [ActualHours] decimal(18,6) NOT NULL DEFAULT 0,
+    [OperationStatusID] bigint NOT NULL DEFAULT 0,
+    [BlockText] nvarchar(255) NULL,
+    [OriginalProductID] bigint NOT NULL DEFAULT 0,
+    [WastagePercentApplied] decimal(18,6) NOT NULL DEFAULT 0,
+    [MoveTo] nvarchar(255) NULL,
+    [DrawingReference] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [MFG_RoutingDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BOMID] bigint NOT NULL DEFAULT 0,
+    [IssueNo] int NOT NULL DEFAULT 0,
+    [DefaultEntry] int NOT NULL DEFAULT 0,
+    [BatchSize] decimal(18,6) NOT NULL DEFAULT 0,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [FGWarehouseID] bigint NOT NULL DEFAULT 0,
+    [BudgetHours] decimal(18,6) NOT NULL DEFAULT 0,
+    [BudgetAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [DebitMaterial] int NOT NULL DEFAULT 0,
+    [CreditFinishedGoods] int NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [WorkCentreID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [MFG_RoutingOperation] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [OperationNo] int NOT NULL DEFAULT 0,
+    [WorkCentreID] bigint NOT NULL DEFAULT 0,
+    [OperationDesc] nvarchar(255) NULL,
+    [SetupHours] decimal(18,6) NOT NULL DEFAULT 0,
+    [FabricationHours] decimal(18,6) NOT NULL DEFAULT 0,
+    [RoutingDetailID] bigint NOT NULL DEFAULT 0,
+    [BOMNodeID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [Quantity] float NOT NULL DEFAULT 0,
+    [ProductDesc] nvarchar(255) NULL,
+    [ProcessUnitCost] float NOT NULL DEFAULT 0,
+    [ProcessTotalCost] float NOT NULL DEFAULT 0,
+    [DrawingReference] nvarchar(255) NULL,
+    [UnitLength] decimal(18,6) NOT NULL DEFAULT 0,
+    [UnitWidth] decimal(18,6) NOT NULL DEFAULT 0,
+    [UnitCount] decimal(18,6) NOT NULL DEFAULT 0,
+    [OperationTypeID] bigint NOT NULL DEFAULT 0,
+    [CommentID] bigint NOT NULL DEFAULT 0,
+    [BlockText] nvarchar(255) NULL,
+    [MoveTo] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [MFG_StdComment] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [BlockText] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [MFG_StdComment_ML] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StdCommentID] bigint NOT NULL DEFAULT 0,
+    [LanguageID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MFG_TimeCard] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [JobID] bigint NOT NULL DEFAULT 0,
+    [EmployeeID] bigint NOT NULL DEFAULT 0,
+    [WorkCentreID] bigint NOT NULL DEFAULT 0,
+    [TimeCardDate] datetime NULL,
+    [NormalHours] float NOT NULL DEFAULT 0,
+    [TimeHalfHours] float NOT NULL DEFAULT 0,
+    [DoubleHours] float NOT NULL DEFAULT 0,
+    [UpdatedFlag] int NOT NULL DEFAULT 0,
+    [BatchCardID] bigint NOT NULL DEFAULT 0,
+    [ShiftID] bigint NOT NULL DEFAULT 0,
+    [WorkedFullShiftFlag] int NOT NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [DateUpdated] datetime NULL,
+    [UpdatedByID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MFG_WorkCentreBins] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BinLocationFromID] bigint NOT NULL DEFAULT 0,
+    [BinLocationToID] bigint NOT NULL DEFAULT 0,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [WorkCentreID] bigint NOT NULL DEFAULT 0,
+    [Ranking] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [QA_MasterProperties] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SectionPID] bigint NOT NULL DEFAULT 0,
+    [CategoryPID] bigint NOT NULL DEFAULT 0,
+    [SectionText] nvarchar(255) NULL,
+    [CategoryText] nvarchar(255) NULL,
+    [Property] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [ValueTypePID] bigint NOT NULL DEFAULT 0,
+    [ExampleTextValue] nvarchar(255) NULL,
+    [ValueRequiredFlag] int NOT NULL DEFAULT 0,
+    [DisplayOrder] float NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [ShortDesc] nvarchar(255) NULL,
+    [UnitTypeID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [QA_PropertySet] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL
+)
+GO
+
+CREATE TABLE [QA_PropertySetLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PropertySetID] bigint NOT NULL DEFAULT 0,
+    [LineNo] int NOT NULL DEFAULT 0,
+    [MasterPropertyID] bigint NOT NULL DEFAULT 0,
+    [DisplayOrder] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [QA_PropertyValue] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [SupplierID] bigint NOT NULL DEFAULT 0,
+    [Serial_Batch] nvarchar(255) NULL,
+    [MfgDate] datetime NULL,
+    [UseByDate] datetime NULL,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [QA_PropertyValueLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PropertyValueID] bigint NOT NULL DEFAULT 0,
+    [MasterPropertyID] bigint NOT NULL DEFAULT 0,
+    [LineNo] int NOT NULL DEFAULT 0,
+    [ValueText] nvarchar(255) NULL,
+    [ValueNumber] float NOT NULL DEFAULT 0,
+    [ValueNotes] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [QA_Question] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [ReferenceTypeID] bigint NOT NULL DEFAULT 0,
+    [Question] nvarchar(255) NULL,
+    [AnswerType] int NOT NULL DEFAULT 0,
+    [ExpectedAnswerFrom] float NOT NULL DEFAULT 0,
+    [ExpectedAnswerTo] float NOT NULL DEFAULT 0,
+    [AnswerRequiredFlag] int NOT NULL DEFAULT 0,
+    [SpawnCorrectQuestionID] bigint NOT NULL DEFAULT 0,
+    [SpawnIncorrectQuestionID] bigint NOT NULL DEFAULT 0,
+    [IncorrectPrompt] nvarchar(255) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [LastUpdatedByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [DataFieldLinkID] bigint NOT NULL DEFAULT 0,
+    [IncorrectAnswerGradeID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [QA_QuestionSetLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [QuestionSetID] bigint NOT NULL DEFAULT 0,
+    [LineNo] int NOT NULL DEFAULT 0,
+    [QuestionID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [VALLATRO_BatchCardStaffEmployee] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [EmployeeID] bigint NOT NULL DEFAULT 0,
+    [EndDateTime] datetime NULL,
+    [StartDateTime] datetime NULL,
+    [WorkCentreID] bigint NOT NULL DEFAULT 0,
+    [ShiftID] bigint NOT NULL DEFAULT 0,
+    [ShiftStartDate] datetime NULL
+)
+GO
+
+CREATE TABLE [VALLATRO_BatchPlanHeader] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TopMostMasterBatchID] bigint NOT NULL DEFAULT 0,
+    [MasterBatchID] bigint NOT NULL DEFAULT 0,
+    [BatchCardID] bigint NOT NULL DEFAULT 0,
+    [UsingStartDate] datetime NULL,
+    [UsingDueDate] datetime NULL,
+    [UsingStartASAP] bigint NOT NULL DEFAULT 0,
+    [UsingHaveReadyBy] bigint NOT NULL DEFAULT 0,
+    [DateScheduleRun] datetime NULL,
+    [ScheduledByUserID] bigint NOT NULL DEFAULT 0,
+    [DateScheduleUpdated] datetime NULL,
+    [UpdatedByUserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [VALLATRO_Container] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [Type] nvarchar(255) NULL,
+    [Capacity] decimal(18,6) NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [KiloCapacityFlag] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [VALLATRO_FormulaContainer] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [FormulaID] bigint NOT NULL DEFAULT 0,
+    [ContainerID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [VALLATRO_FormulaCost] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [FormulaID] bigint NOT NULL DEFAULT 0,
+    [CostID] bigint NOT NULL DEFAULT 0,
+    [CostValue] float NOT NULL DEFAULT 0,
+    [ParentProductID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [VALLATRO_FormulaHistory] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [LogWhen] datetime NULL,
+    [Action] bigint NOT NULL DEFAULT 0,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [FormulaID] bigint NOT NULL DEFAULT 0
+)
 GO
 
 -- Messaging and integration: e-mail, notifications, imports
