@@ -4586,10 +4586,11 @@ INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmInvoiceUpdate_Perio
 GO
 
 
--- Finance (the rest): invoice lines, sublines, distribution and runs; creditor journals, payments,
--- cheques and exports; debtor journals; bank deposits and reconciliation; prompt payments; GL
--- budgets and mappings; BAS, withholding and Thai tax; assets; the debug log. Types as the entity
--- classes hold them (cls_<Table>), else as the code's SQL writes and reads them.
+-- Finance (the rest): invoice lines, sublines, distributions and runs, service credit lines;
+-- creditors' GL accounts, communications, journals, payments, cheques, initial loads, invoice
+-- containers and exports; debtor journals and web users; bank deposits and reconciliation; prompt
+-- payments; GL budgets and mappings; BAS, withholding and Thai tax; assets; fleets; the debug log.
+-- Types as the entity classes hold them (cls_<Table>), else as the code's SQL writes and reads them.
 CREATE TABLE [AMS_Depreciation] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AssetID] bigint NOT NULL DEFAULT 0,
@@ -5220,6 +5221,7 @@ CREATE TABLE [WMS_ServiceCreditLine] (
 )
 GO
 
+
 -- Manufacturing: BOM, jobs, batch cards
 
 CREATE TABLE [MFG_BOM] (
@@ -5407,7 +5409,8 @@ GO
 
 -- Manufacturing (the rest): job operations, completions, time cards and external movements;
 -- routings and standard comments; chassis and floor plans; QA properties and questions; formula
--- containers, costs and history; batch plans and batch card staff; employees' other languages.
+-- containers, costs and history; batch plans and batch card staff; employees' other languages;
+-- the exceptions of job status imports.
 CREATE TABLE [Employee_ML] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [EmployeeID] bigint NOT NULL DEFAULT 0,
@@ -5773,6 +5776,7 @@ CREATE TABLE [VALLATRO_FormulaHistory] (
     [FormulaID] bigint NOT NULL DEFAULT 0
 )
 GO
+
 
 -- Messaging and integration: e-mail, notifications, imports
 
