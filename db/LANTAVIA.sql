@@ -5423,8 +5423,8 @@ GO
 CREATE TABLE [ManifestLineImportExceptions] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [ManifestLineID] bigint NOT NULL DEFAULT 0,
-    [RawDataLine] nvarchar(255) NULL,
-    [ErrorMessage] nvarchar(255) NULL,
+    [RawDataLine] nvarchar(max) NULL,
+    [ErrorMessage] nvarchar(max) NULL,
     [FileName] nvarchar(255) NULL,
     [LogWhen] datetime NULL,
     [ManifestLineImportExceptionTypeID] bigint NOT NULL DEFAULT 0,
@@ -5516,7 +5516,7 @@ CREATE TABLE [MFG_JobOperation] (
     [EndDate] datetime NULL,
     [ActualHours] decimal(18,6) NOT NULL DEFAULT 0,
     [OperationStatusID] bigint NOT NULL DEFAULT 0,
-    [BlockText] nvarchar(255) NULL,
+    [BlockText] nvarchar(max) NULL,
     [OriginalProductID] bigint NOT NULL DEFAULT 0,
     [WastagePercentApplied] decimal(18,6) NOT NULL DEFAULT 0,
     [MoveTo] nvarchar(255) NULL,
@@ -5563,7 +5563,7 @@ CREATE TABLE [MFG_RoutingOperation] (
     [UnitCount] decimal(18,6) NOT NULL DEFAULT 0,
     [OperationTypeID] bigint NOT NULL DEFAULT 0,
     [CommentID] bigint NOT NULL DEFAULT 0,
-    [BlockText] nvarchar(255) NULL,
+    [BlockText] nvarchar(max) NULL,
     [MoveTo] nvarchar(255) NULL
 )
 GO
@@ -5572,7 +5572,7 @@ CREATE TABLE [MFG_StdComment] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Code] nvarchar(255) NULL,
     [Description] nvarchar(255) NULL,
-    [BlockText] nvarchar(255) NULL
+    [BlockText] nvarchar(max) NULL
 )
 GO
 
@@ -5678,7 +5678,7 @@ CREATE TABLE [QA_PropertyValueLine] (
     [LineNo] int NOT NULL DEFAULT 0,
     [ValueText] nvarchar(255) NULL,
     [ValueNumber] float NOT NULL DEFAULT 0,
-    [ValueNotes] nvarchar(255) NULL
+    [ValueNotes] nvarchar(max) NULL
 )
 GO
 
