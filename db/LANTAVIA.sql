@@ -1253,6 +1253,22 @@ CREATE TABLE [TMS_VehicleType] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Code] nvarchar(255) NULL,
     [Description] nvarchar(255) NULL,
+    [Tyres] int NOT NULL DEFAULT 0,
+    [Spares] int NOT NULL DEFAULT 0,
+    [KGCapacity] float NOT NULL DEFAULT 0,
+    [CubicCapacity] float NOT NULL DEFAULT 0,
+    [ContainerCapacity] float NOT NULL DEFAULT 0,
+    [PreTripQuestionSetID] bigint NOT NULL DEFAULT 0,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [AverageDistance] float NOT NULL DEFAULT 0,
+    [CasualFlag] int NOT NULL DEFAULT 0,
+    [CategoryID] bigint NOT NULL DEFAULT 0,
+    [ManifestStartQuSetID] bigint NOT NULL DEFAULT 0,
+    [ManifestCompleteQuSetID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
     [PrimeMoverFlag] int NOT NULL DEFAULT 0
 )
 GO
@@ -1343,6 +1359,8 @@ CREATE TABLE [PurchaseCredit] (
     [ConsignmentRef] nvarchar(255) NULL,
     [CustomerID] bigint NOT NULL DEFAULT 0,
     [SupplierID] bigint NOT NULL DEFAULT 0,
+    [InvoiceID] bigint NOT NULL DEFAULT 0,
+    [FinancialStatusID] bigint NOT NULL DEFAULT 0,
     [ReceiverAddressID] bigint NOT NULL DEFAULT 0
 )
 GO
@@ -1712,6 +1730,8 @@ CREATE TABLE [Creditor] (
     [PostalAddressID] bigint NOT NULL DEFAULT 0,
     [OperationalAddressID] bigint NOT NULL DEFAULT 0,
     [TermsID] bigint NOT NULL DEFAULT 0,
+    [PaymentTypeID] bigint NOT NULL DEFAULT 0,
+    [CreditorGroupID] bigint NOT NULL DEFAULT 0,
     [CurrentBalance] decimal(18,6) NOT NULL DEFAULT 0
 )
 GO
@@ -1857,6 +1877,7 @@ CREATE TABLE [FMS_DistributionDetail] (
     [GL_LocationID] bigint NOT NULL DEFAULT 0,
     [Amount] decimal(18,6) NOT NULL DEFAULT 0,
     [ExchangeRate] float NOT NULL DEFAULT 0,
+    [JournalLineID] bigint NOT NULL DEFAULT 0,
     [CurrencyID] bigint NOT NULL DEFAULT 0
 )
 GO
@@ -3236,6 +3257,8 @@ CREATE TABLE [TMS_Consignment] (
     [PickupAttempts] int NOT NULL DEFAULT 0,
     [PODImageFilename] nvarchar(255) NOT NULL DEFAULT '',
     [LabelPrintCount] int NOT NULL DEFAULT 0,
+    [PickupReportedFlag] int NOT NULL DEFAULT 0,
+    [DeliveryReportedFlag] int NOT NULL DEFAULT 0,
     [DestinationDeliveredDate] datetime NULL
 )
 GO
@@ -3444,6 +3467,7 @@ CREATE TABLE [TMS_ConsignmentPlanning] (
     [OutActualFlag] int NOT NULL DEFAULT 0,
     [LastMovementDate] datetime NULL,
     [InProposedFlag] int NOT NULL DEFAULT 0,
+    [RemovedFromActiveManifestFlag] int NOT NULL DEFAULT 0,
     [ActualArrivalTime] datetime NULL
 )
 GO
@@ -3511,6 +3535,12 @@ GO
 CREATE TABLE [TMS_ManifestFleet] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [FleetID] bigint NOT NULL DEFAULT 0,
+    [Weight] decimal(18,6) NOT NULL DEFAULT 0,
+    [Cubic] decimal(18,6) NOT NULL DEFAULT 0,
+    [Items] decimal(18,6) NOT NULL DEFAULT 0,
+    [Pallets] decimal(18,6) NOT NULL DEFAULT 0,
+    [PalletSpaces] decimal(18,6) NOT NULL DEFAULT 0,
+    [Consignments] int NOT NULL DEFAULT 0,
     [ManifestID] bigint NOT NULL DEFAULT 0
 )
 GO
@@ -3603,6 +3633,8 @@ CREATE TABLE [TMS_Manifest] (
     [LastActivity] datetime NULL,
     [PDAUserCount] int NOT NULL DEFAULT 0,
     [UserDef1] nvarchar(255) NOT NULL DEFAULT '',
+    [TotalRevenueUpdated] datetime NULL,
+    [PickListPrintCount] int NOT NULL DEFAULT 0,
     [UserDef2] nvarchar(255) NOT NULL DEFAULT ''
 )
 GO
@@ -3765,13 +3797,15 @@ GO
 
 CREATE TABLE [TMS_ConsignmentPallet] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [PODID] bigint NOT NULL DEFAULT 0,
     [ConsignmentID] bigint NOT NULL DEFAULT 0,
     [PalletCompanyID] bigint NOT NULL DEFAULT 0,
     [QtyIn] decimal(18,6) NOT NULL DEFAULT 0,
     [QtyOut] decimal(18,6) NOT NULL DEFAULT 0,
     [PalletTransferNo] nvarchar(255) NOT NULL DEFAULT '',
-    [QtyExchange] decimal(18,6) NOT NULL DEFAULT 0
+    [QtyExchange] decimal(18,6) NOT NULL DEFAULT 0,
+    [IsManuallyCompleted] int NOT NULL DEFAULT 0,
+    [PODID] bigint NOT NULL DEFAULT 0,
+    [IsOnPOD] int NOT NULL DEFAULT 0
 )
 GO
 
@@ -3866,6 +3900,1990 @@ CREATE TABLE [AreaToAreaCustomer] (
 )
 GO
 
+-- Transport: the PDA queues (deliveries, pickups, manifests, pallets, photos, locations), POD and POP,
+-- delivery runs, transport packages, consignment and manifest templates, GPS, driver and
+-- subcontractor pay, pre-delivery confirmations, odometers, post codes and areas.
+CREATE TABLE [BarcodeScanLog] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Barcode] nvarchar(255) NOT NULL DEFAULT '',
+    [ScanDate] datetime NULL,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [DepotID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [ScanActionID] bigint NOT NULL DEFAULT 0,
+    [ManifestQueueID] bigint NOT NULL DEFAULT 0,
+    [DepotDockLocationID] bigint NOT NULL DEFAULT 0,
+    [ScanQuantity] decimal(18,6) NOT NULL DEFAULT 0,
+    [CNItemLineID] bigint NOT NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [IsDraft] int NOT NULL DEFAULT 0,
+    [TransportPackageID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ReceiverAreaID] bigint NOT NULL DEFAULT 0,
+    [ReceiverDepotID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ConsignmentInvoiceDocument] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [Reference] nvarchar(255) NOT NULL DEFAULT '',
+    [Filename] nvarchar(255) NOT NULL DEFAULT '',
+    [FolderName] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [ConsignmentScanFile] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Filename] nvarchar(255) NOT NULL DEFAULT '',
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [DebtorCommsDetails] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AttachFileFormatTypeID] bigint NOT NULL DEFAULT 0,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [DeliveryMethodID] bigint NOT NULL DEFAULT 0,
+    [EmailTypeID] bigint NOT NULL DEFAULT 0,
+    [ExportMailingTypeID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [DeliveryChargeAccount] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ReferenceID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [DeliveryRun] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DepotID] bigint NOT NULL DEFAULT 0,
+    [Code] nvarchar(255) NOT NULL DEFAULT '',
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [Active] int NOT NULL DEFAULT 1,
+    [Notes] nvarchar(max) NOT NULL DEFAULT '',
+    [LastUpdated] datetime NULL,
+    [DoNotScheduleFlag] int NOT NULL DEFAULT 0,
+    [SubcontractorID] bigint NOT NULL DEFAULT 0,
+    [AutoManifestTimeFrom] datetime NULL,
+    [AutoManifestTimeTo] datetime NULL,
+    [CutOffTime] datetime NULL,
+    [NextDayCutOffFlag] int NOT NULL DEFAULT 0,
+    [BusinessDaysInAdvance] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [DeliveryRun_ML] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NOT NULL DEFAULT '',
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [DeliveryRunID] bigint NOT NULL DEFAULT 0,
+    [LanguageID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [DeliveryRunArea] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DeliveryRunID] bigint NOT NULL DEFAULT 0,
+    [PickupDeliveryAreaID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [DeliveryRunDay] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DeliveryRunID] bigint NOT NULL DEFAULT 0,
+    [OffsetDays] int NOT NULL DEFAULT 0,
+    [StartTime] datetime NULL
+)
+GO
+
+CREATE TABLE [DeliveryRunPostCode] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DeliveryRunID] bigint NOT NULL DEFAULT 0,
+    [PostCode] nvarchar(255) NOT NULL DEFAULT '',
+    [Suburb] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [DirectoryConfig] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DirectoryTypeID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [DirectoryPath] nvarchar(max) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [MeterReading] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ReferenceTypeID] bigint NOT NULL DEFAULT 0,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [ReferenceLineID] bigint NOT NULL DEFAULT 0,
+    [LineNumber] int NOT NULL DEFAULT 0,
+    [Code] nvarchar(255) NOT NULL DEFAULT '',
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [Value] nvarchar(255) NOT NULL DEFAULT '',
+    [RecordingTypeID] bigint NOT NULL DEFAULT 0,
+    [Latitude] float NOT NULL DEFAULT 0,
+    [Longitude] float NOT NULL DEFAULT 0,
+    [CreatedDateTime] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [ValueEnteredDateTime] datetime NULL,
+    [ValueEnteredByID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PDA_ConsignmentPalletQueue] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PDAUID] nvarchar(255) NOT NULL DEFAULT '',
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [PalletCompanyID] bigint NOT NULL DEFAULT 0,
+    [QtyIn] decimal(18,6) NOT NULL DEFAULT 0,
+    [QtyOut] decimal(18,6) NOT NULL DEFAULT 0,
+    [PalletTransferNo] nvarchar(255) NOT NULL DEFAULT '',
+    [QtyExchange] decimal(18,6) NOT NULL DEFAULT 0,
+    [IsManuallyCompleted] int NOT NULL DEFAULT 0,
+    [PODID] bigint NOT NULL DEFAULT 0,
+    [IsOnPOD] int NOT NULL DEFAULT 0,
+    [LastUserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PDA_ConsignmentPhotoQueue] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PDAUID] nvarchar(255) NOT NULL DEFAULT '',
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [TransportPackageID] bigint NOT NULL DEFAULT 0,
+    [EventTypeID] int NOT NULL DEFAULT 0,
+    [FileName] nvarchar(255) NOT NULL DEFAULT '',
+    [FileContent] varbinary(max) NULL,
+    [Latitude] float NOT NULL DEFAULT 0,
+    [Longitude] float NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PDA_DriverExtraCharges] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PDAUID] nvarchar(255) NOT NULL DEFAULT '',
+    [POPID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [ChargeID] bigint NOT NULL DEFAULT 0,
+    [ChargeQuantity] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargeAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargeNotes] nvarchar(max) NOT NULL DEFAULT '',
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [DriverID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PDA_LocationLog] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DeviceID] nvarchar(255) NOT NULL DEFAULT '',
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [Timestamp] datetime NULL,
+    [Latitude] float NOT NULL DEFAULT 0,
+    [Longitude] float NOT NULL DEFAULT 0,
+    [Speed] float NOT NULL DEFAULT 0,
+    [Course] float NOT NULL DEFAULT 0,
+    [Altitude] float NOT NULL DEFAULT 0,
+    [Accuracy] float NOT NULL DEFAULT 0,
+    [ServerDatetime] datetime NULL,
+    [MachineName] nvarchar(255) NOT NULL DEFAULT '',
+    [LocationEventID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PDA_ManifestQueue] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [TransportPackageID] bigint NOT NULL DEFAULT 0,
+    [UpdateType] int NOT NULL DEFAULT 0,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [WhenQueued] datetime NULL,
+    [Processed] int NOT NULL DEFAULT 0,
+    [LastError] nvarchar(max) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [PDA_Pickups] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [Notified] bit NOT NULL DEFAULT 0,
+    [Pickedup] bit NOT NULL DEFAULT 0,
+    [NotPickedUp] bit NOT NULL DEFAULT 0,
+    [TailLiftOnPickupFlag] int NOT NULL DEFAULT 0,
+    [SideLoaderOnPickupFlag] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PDA_UpdateQueue] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PDAUID] nvarchar(255) NOT NULL DEFAULT '',
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [DepotID] bigint NOT NULL DEFAULT 0,
+    [DriverID] bigint NOT NULL DEFAULT 0,
+    [DateSigned] datetime NULL,
+    [Arrived] datetime NULL,
+    [ReceivedBy] nvarchar(255) NOT NULL DEFAULT '',
+    [ConditionID] bigint NOT NULL DEFAULT 0,
+    [ConditionNote] nvarchar(max) NOT NULL DEFAULT '',
+    [PODReasonID] bigint NOT NULL DEFAULT 0,
+    [Latitude] float NOT NULL DEFAULT 0,
+    [Longitude] float NOT NULL DEFAULT 0,
+    [SignatureImage] varbinary(max) NULL,
+    [IsAdditionalPOD] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PDA_UpdateQueueItems] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PDAUID] nvarchar(255) NOT NULL DEFAULT '',
+    [Barcode] nvarchar(255) NOT NULL DEFAULT '',
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [RemoveFromManifest] bit NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [CNItemLineID] bigint NOT NULL DEFAULT 0,
+    [NotDeliveredReasonID] bigint NOT NULL DEFAULT 0,
+    [NotDeliveredReasonNote] nvarchar(max) NOT NULL DEFAULT '',
+    [TransportPackageID] bigint NOT NULL DEFAULT 0,
+    [TailLiftOnDeliveryFlag] int NOT NULL DEFAULT 0,
+    [SideLoaderOnDeliveryFlag] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PickupDeliveryAreaDepot] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DepotID] bigint NOT NULL DEFAULT 0,
+    [PickupDeliveryAreaID] bigint NOT NULL DEFAULT 0,
+    [IsDefault] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [Postcode] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Postcode] nvarchar(255) NOT NULL DEFAULT '',
+    [Suburb] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [PostCodeToDeliveryArea] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Suburb] nvarchar(255) NOT NULL DEFAULT '',
+    [PostCode] nvarchar(255) NOT NULL DEFAULT '',
+    [PickupDeliveryAreaID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [DateCreated] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [DateUpdated] datetime NULL,
+    [UpdatedByID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PostCodeToDeliveryAreaCustomer] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PostCodeToDeliveryAreaID] bigint NOT NULL DEFAULT 0,
+    [CustomerGroupID] bigint NOT NULL DEFAULT 0,
+    [CustomerID] bigint NOT NULL DEFAULT 0,
+    [PickupDeliveryAreaID] bigint NOT NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [DateUpdated] datetime NULL,
+    [UpdatedByID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [RouteLines] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [RouteHeaderID] bigint NOT NULL DEFAULT 0,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [RefType] int NOT NULL DEFAULT 0,
+    [Distance] decimal(18,6) NOT NULL DEFAULT 0,
+    [Sequence] int NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [ServerConsignmentDimensions] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentLineID] bigint NOT NULL DEFAULT 0,
+    [Items] decimal(18,6) NOT NULL DEFAULT 0,
+    [Pallets] decimal(18,6) NOT NULL DEFAULT 0,
+    [Weight] decimal(18,6) NOT NULL DEFAULT 0,
+    [Width] decimal(18,6) NOT NULL DEFAULT 0,
+    [Length] decimal(18,6) NOT NULL DEFAULT 0,
+    [Cubic] decimal(18,6) NOT NULL DEFAULT 0,
+    [Height] decimal(18,6) NOT NULL DEFAULT 0,
+    [PrintLabelsFlag] int NOT NULL DEFAULT 0,
+    [CNItemLineID] int NOT NULL DEFAULT 0,
+    [ServerQueueID] int NOT NULL DEFAULT 0,
+    [IsDeletionFlag] int NOT NULL DEFAULT 0,
+    [LineReference] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [ServerConsignmentNewLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [LineNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ServerConsignmentLineID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [Reference] nvarchar(255) NOT NULL DEFAULT '',
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [CommodityID] bigint NOT NULL DEFAULT 0,
+    [FreightTypeID] bigint NOT NULL DEFAULT 0,
+    [ProdAltUOMID] bigint NOT NULL DEFAULT 0,
+    [UOMID] bigint NOT NULL DEFAULT 0,
+    [ServerQueueID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SubcontractorPaymentDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SubcontractorPaymentHeaderID] bigint NOT NULL DEFAULT 0,
+    [WorkingDate] datetime NULL,
+    [WorkingHours] float NOT NULL DEFAULT 0,
+    [HourlyRate] decimal(18,6) NOT NULL DEFAULT 0,
+    [TypeID] bigint NOT NULL DEFAULT 0,
+    [LineNotes] nvarchar(max) NOT NULL DEFAULT '',
+    [LineTotalCost] nvarchar(255) NOT NULL DEFAULT '',
+    [Override] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SubcontractorPaymentHeader] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PaymentNo] nvarchar(255) NOT NULL DEFAULT '',
+    [PaymentDate] datetime NULL,
+    [SubcontractorID] bigint NOT NULL DEFAULT 0,
+    [HourlyRate] decimal(18,6) NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NOT NULL DEFAULT '',
+    [TotalDeliveryHours] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalPickupHours] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalDeliveryCost] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalPickupCost] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalAmount] float NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [GLLocationID] bigint NOT NULL DEFAULT 0,
+    [CreatedBy] bigint NOT NULL DEFAULT 0,
+    [LastUpdatedBy] bigint NOT NULL DEFAULT 0,
+    [NetAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalTax] decimal(18,6) NOT NULL DEFAULT 0,
+    [CreatedDate] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [Printed] int NOT NULL DEFAULT 0,
+    [InvoiceID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_CNPreDelivery] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConfirmationResultID] bigint NOT NULL DEFAULT 0,
+    [SenderReceiverID] bigint NOT NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [UpdatedByID] bigint NOT NULL DEFAULT 0,
+    [BookedWith] nvarchar(255) NOT NULL DEFAULT '',
+    [BookinDate] datetime NULL
+)
+GO
+
+CREATE TABLE [TMS_CNPreDeliveryLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [CNPreDeliveryID] bigint NOT NULL DEFAULT 0,
+    [ConfirmedDeliveryDate] datetime NULL,
+    [Notes] nvarchar(max) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [TMS_CNQuote] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Consignment_Number] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [TMS_CNQuoteExtraCharge] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ChargeID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [Priority] int NOT NULL DEFAULT 0,
+    [Quantity] float NOT NULL DEFAULT 0,
+    [FixedAmount] float NOT NULL DEFAULT 0,
+    [Rate] float NOT NULL DEFAULT 0,
+    [TaxAmount] float NOT NULL DEFAULT 0,
+    [TaxID] bigint NOT NULL DEFAULT 0,
+    [Total] float NOT NULL DEFAULT 0,
+    [Comment] nvarchar(max) NOT NULL DEFAULT '',
+    [Override] int NOT NULL DEFAULT 0,
+    [GLAccountID] bigint NOT NULL DEFAULT 0,
+    [AutoPopulated] int NOT NULL DEFAULT 0,
+    [AutoPopulatedByContext] int NOT NULL DEFAULT 0,
+    [AutoPopulatedLinkID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_CommodityDebtor] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CommodityID] bigint NOT NULL DEFAULT 0,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [BlockUse] int NOT NULL DEFAULT 0,
+    [AllowUse] int NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentBCTI] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [BCTI_ProposedAmt] float NOT NULL DEFAULT 0,
+    [BCTI_PaymentAmt] float NOT NULL DEFAULT 0,
+    [BCTI_InvoiceDate] datetime NULL,
+    [BCTI_FileDate] datetime NULL,
+    [BCTI_Reference] nvarchar(255) NOT NULL DEFAULT '',
+    [BCTI_InvoiceNo] nvarchar(255) NOT NULL DEFAULT '',
+    [ConsignCreditID] bigint NOT NULL DEFAULT 0,
+    [Reconciled] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentBookingReference] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [BookingReference] nvarchar(255) NOT NULL DEFAULT '',
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentBookingReferences] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [BookingReference] nvarchar(255) NOT NULL DEFAULT '',
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentChangeLog] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [DateUpdated] datetime NULL,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [ReasonID] bigint NOT NULL DEFAULT 0,
+    [DateSent] datetime NULL,
+    [NotSent] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentStatusID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentCostUpload] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Charges] float NOT NULL DEFAULT 0,
+    [UploadDateTime] datetime NULL,
+    [InvoiceNo] nvarchar(255) NOT NULL DEFAULT '',
+    [ConsignmentNo] nvarchar(255) NOT NULL DEFAULT '',
+    [Reversed] int NOT NULL DEFAULT 0,
+    [SubcontractorCode] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentExternalTracking] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [Barcode] nvarchar(255) NOT NULL DEFAULT '',
+    [Status] nvarchar(255) NOT NULL DEFAULT '',
+    [MilestoneDate] datetime NULL,
+    [ETA] datetime NULL
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentNumber] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [SenderReceiverID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [CreatedDate] datetime NULL,
+    [CreatedBy] bigint NOT NULL DEFAULT 0,
+    [StatusChangedBy] bigint NOT NULL DEFAULT 0,
+    [WrittenBy] bigint NOT NULL DEFAULT 0,
+    [WrittenTxnDate] datetime NULL
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentPhotos] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PDAUID] nvarchar(255) NOT NULL DEFAULT '',
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [EventTypeID] int NOT NULL DEFAULT 0,
+    [FileName] nvarchar(255) NOT NULL DEFAULT '',
+    [Latitude] float NOT NULL DEFAULT 0,
+    [Longitude] float NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentTemplate] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NOT NULL DEFAULT '',
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [Pickup_Monday] int NOT NULL DEFAULT 0,
+    [Pickup_Tuesday] int NOT NULL DEFAULT 0,
+    [Pickup_Wednesday] int NOT NULL DEFAULT 0,
+    [Pickup_Thursday] int NOT NULL DEFAULT 0,
+    [Pickup_Friday] int NOT NULL DEFAULT 0,
+    [Pickup_Saturday] int NOT NULL DEFAULT 0,
+    [Pickup_Sunday] int NOT NULL DEFAULT 0,
+    [AutoCreate] int NOT NULL DEFAULT 0,
+    [AutoCreate_StartDate] datetime NULL,
+    [AutoCreate_EndDate] datetime NULL,
+    [AutoCreate_DaysPriorToPickup] int NOT NULL DEFAULT 0,
+    [Consignment_Number] nvarchar(255) NOT NULL DEFAULT '',
+    [Consignment_Reference] nvarchar(255) NOT NULL DEFAULT '',
+    [Consignment_Date] datetime NULL,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [CustomerReference] nvarchar(255) NOT NULL DEFAULT '',
+    [SenderID] bigint NOT NULL DEFAULT 0,
+    [SenderManAddress] int NOT NULL DEFAULT 0,
+    [SenderAddressID] bigint NOT NULL DEFAULT 0,
+    [SenderName] nvarchar(255) NOT NULL DEFAULT '',
+    [SenderContactName] nvarchar(255) NOT NULL DEFAULT '',
+    [SenderTelephoneNo] nvarchar(255) NOT NULL DEFAULT '',
+    [SenderAreaID] bigint NOT NULL DEFAULT 0,
+    [PickupFlag] int NOT NULL DEFAULT 0,
+    [PickupDate] datetime NULL,
+    [PickupTimeFrom] datetime NULL,
+    [PickupTimeTo] datetime NULL,
+    [ReceiverID] bigint NOT NULL DEFAULT 0,
+    [ReceiverManAddress] int NOT NULL DEFAULT 0,
+    [ReceiverAddressID] bigint NOT NULL DEFAULT 0,
+    [ReceiverName] nvarchar(255) NOT NULL DEFAULT '',
+    [ReceiverContactName] nvarchar(255) NOT NULL DEFAULT '',
+    [ReceiverTelephoneNo] nvarchar(255) NOT NULL DEFAULT '',
+    [ReceiverAreaID] bigint NOT NULL DEFAULT 0,
+    [DeliveryFlag] int NOT NULL DEFAULT 0,
+    [DeliveryDate] datetime NULL,
+    [DeliveryTimeFrom] datetime NULL,
+    [DeliveryTimeTo] datetime NULL,
+    [ActualDeliveryDate] datetime NULL,
+    [ActualDeliveryTime] datetime NULL,
+    [FinancialStatusID] bigint NOT NULL DEFAULT 0,
+    [PhysicalStatusID] bigint NOT NULL DEFAULT 0,
+    [Instructions] nvarchar(max) NOT NULL DEFAULT '',
+    [FreightTypeID] bigint NOT NULL DEFAULT 0,
+    [SalesmanID] bigint NOT NULL DEFAULT 0,
+    [PrintedFlag] int NOT NULL DEFAULT 0,
+    [PODRequiredFlag] int NOT NULL DEFAULT 0,
+    [TransportModeID] bigint NOT NULL DEFAULT 0,
+    [ChargeZoneID] bigint NOT NULL DEFAULT 0,
+    [DGClassID] bigint NOT NULL DEFAULT 0,
+    [DGSubClassID] bigint NOT NULL DEFAULT 0,
+    [DGUNIDNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [DGShippingDesc] nvarchar(255) NOT NULL DEFAULT '',
+    [DGPAckGroupID] bigint NOT NULL DEFAULT 0,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [SubTotal] decimal(18,6) NOT NULL DEFAULT 0,
+    [OrgSubTotal] decimal(18,6) NOT NULL DEFAULT 0,
+    [OverrideSubTotal] int NOT NULL DEFAULT 0,
+    [ExtraCharges] decimal(18,6) NOT NULL DEFAULT 0,
+    [Tax] decimal(18,6) NOT NULL DEFAULT 0,
+    [Total] decimal(18,6) NOT NULL DEFAULT 0,
+    [Note] nvarchar(max) NOT NULL DEFAULT '',
+    [Forwarding_PreforwarderID] bigint NOT NULL DEFAULT 0,
+    [Forwarding_OnforwarderID] bigint NOT NULL DEFAULT 0,
+    [Forwarding_PreforwardingReference] nvarchar(255) NOT NULL DEFAULT '',
+    [Forwarding_OnforwardingReference] nvarchar(255) NOT NULL DEFAULT '',
+    [InsurerOfGoods] nvarchar(255) NOT NULL DEFAULT '',
+    [InsuredValue] float NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [DateEntered] datetime NULL,
+    [AutoPickup] int NOT NULL DEFAULT 0,
+    [AutoDelivery] int NOT NULL DEFAULT 0,
+    [CubicWeight] float NOT NULL DEFAULT 0,
+    [ChargeWeight] float NOT NULL DEFAULT 0,
+    [CubicOnForwardWeight] float NOT NULL DEFAULT 0,
+    [ChargeOnForwardWeight] float NOT NULL DEFAULT 0,
+    [CustomerManAddress] int NOT NULL DEFAULT 0,
+    [CustomerAddress] nvarchar(255) NOT NULL DEFAULT '',
+    [CustomerContactName] nvarchar(255) NOT NULL DEFAULT '',
+    [CustomerName] nvarchar(255) NOT NULL DEFAULT '',
+    [InvoiceID] bigint NOT NULL DEFAULT 0,
+    [CNQuoteID] bigint NOT NULL DEFAULT 0,
+    [CustomerOrderID] bigint NOT NULL DEFAULT 0,
+    [ConsignImported] int NOT NULL DEFAULT 0,
+    [WebUserID] bigint NOT NULL DEFAULT 0,
+    [PickupDepotID] bigint NOT NULL DEFAULT 0,
+    [DeliveryDepotID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentTemplateExtraCharges] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ChargeID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [Priority] int NOT NULL DEFAULT 0,
+    [Quantity] float NOT NULL DEFAULT 0,
+    [FixedAmount] float NOT NULL DEFAULT 0,
+    [Rate] float NOT NULL DEFAULT 0,
+    [TaxID] bigint NOT NULL DEFAULT 0,
+    [TaxAmount] float NOT NULL DEFAULT 0,
+    [Total] float NOT NULL DEFAULT 0,
+    [Comment] nvarchar(max) NOT NULL DEFAULT '',
+    [Override] int NOT NULL DEFAULT 0,
+    [GLAccountID] bigint NOT NULL DEFAULT 0,
+    [AutoPopulated] int NOT NULL DEFAULT 0,
+    [AutoPopulatedByContext] int NOT NULL DEFAULT 0,
+    [AutoPopulatedLinkID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentTemplateLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [LineNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [Reference] nvarchar(255) NOT NULL DEFAULT '',
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [CommodityID] bigint NOT NULL DEFAULT 0,
+    [Items] decimal(18,6) NOT NULL DEFAULT 0,
+    [Pallets] decimal(18,6) NOT NULL DEFAULT 0,
+    [PalletTypeID] bigint NOT NULL DEFAULT 0,
+    [PalletSpaces] decimal(18,6) NOT NULL DEFAULT 0,
+    [Weight] float NOT NULL DEFAULT 0,
+    [Width] decimal(18,6) NOT NULL DEFAULT 0,
+    [Length] decimal(18,6) NOT NULL DEFAULT 0,
+    [Height] decimal(18,6) NOT NULL DEFAULT 0,
+    [Cubic] float NOT NULL DEFAULT 0,
+    [ChargeQuantity] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargingMethodID] bigint NOT NULL DEFAULT 0,
+    [ChargeRate] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargeFixedAmt] decimal(18,6) NOT NULL DEFAULT 0,
+    [MinChargeAmt] decimal(18,6) NOT NULL DEFAULT 0,
+    [TaxID] bigint NOT NULL DEFAULT 0,
+    [LineTax] float NOT NULL DEFAULT 0,
+    [LineTotal] float NOT NULL DEFAULT 0,
+    [Comment] nvarchar(max) NOT NULL DEFAULT '',
+    [DGClassID] bigint NOT NULL DEFAULT 0,
+    [DGSubClassID] bigint NOT NULL DEFAULT 0,
+    [DGUNIDNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [DGShippingDesc] nvarchar(255) NOT NULL DEFAULT '',
+    [DGPackGroupID] bigint NOT NULL DEFAULT 0,
+    [DGPackTypeDesc] nvarchar(255) NOT NULL DEFAULT '',
+    [DGNumberOfPacks] int NOT NULL DEFAULT 0,
+    [DGQty] float NOT NULL DEFAULT 0,
+    [DG_UOMID] bigint NOT NULL DEFAULT 0,
+    [FreightTypeID] bigint NOT NULL DEFAULT 0,
+    [DGFreightFlag] int NOT NULL DEFAULT 0,
+    [UOMID] bigint NOT NULL DEFAULT 0,
+    [DeclaredItems] decimal(18,6) NOT NULL DEFAULT 0,
+    [DeclaredPallets] decimal(18,6) NOT NULL DEFAULT 0,
+    [DeclaredWeight] float NOT NULL DEFAULT 0,
+    [DeclaredWidth] float NOT NULL DEFAULT 0,
+    [DeclaredLength] float NOT NULL DEFAULT 0,
+    [DeclaredHeight] float NOT NULL DEFAULT 0,
+    [DeclaredCubic] float NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_Container] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ContainerTypeID] bigint NOT NULL DEFAULT 0,
+    [ContainerNo] nvarchar(255) NOT NULL DEFAULT '',
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [Active] int NOT NULL DEFAULT 1,
+    [CreatedDate] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [CreatedBy] bigint NOT NULL DEFAULT 0,
+    [LastUpdatedBy] bigint NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [Weight] bigint NOT NULL DEFAULT 0,
+    [CustomerContainer] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ContainerTracking] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ContainerID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [DepotID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [ArrivedDate] datetime NULL,
+    [SenderReceiverID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [TransportPackageID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_DriverDocument] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DriverID] bigint NOT NULL DEFAULT 0,
+    [FileName] nvarchar(255) NOT NULL DEFAULT '',
+    [DisplayFileName] nvarchar(255) NOT NULL DEFAULT '',
+    [WhenAdded] datetime NULL,
+    [AddedByID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_DriverPayment] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PaymentNo] nvarchar(255) NOT NULL DEFAULT '',
+    [PaymentDate] datetime NULL,
+    [DriverID] bigint NOT NULL DEFAULT 0,
+    [RunsheetID] bigint NOT NULL DEFAULT 0,
+    [OperatingDepotID] bigint NOT NULL DEFAULT 0,
+    [ReasonID] bigint NOT NULL DEFAULT 0,
+    [Amount] float NOT NULL DEFAULT 0,
+    [Remarks] nvarchar(255) NOT NULL DEFAULT '',
+    [Active] int NOT NULL DEFAULT 1,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [TMS_DriverPaymtDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DriverPaymtHeaderID] bigint NOT NULL DEFAULT 0,
+    [WorkingDate] datetime NULL,
+    [WorkingHours] float NOT NULL DEFAULT 0,
+    [LineNotes] nvarchar(max) NOT NULL DEFAULT '',
+    [HourlyRate] float NOT NULL DEFAULT 0,
+    [LineTotalCost] nvarchar(255) NOT NULL DEFAULT '',
+    [TypeID] bigint NOT NULL DEFAULT 0,
+    [Override] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_DriverPaymtHeader] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PaymentNo] nvarchar(255) NOT NULL DEFAULT '',
+    [PaymentDate] datetime NULL,
+    [DriverID] bigint NOT NULL DEFAULT 0,
+    [HourlyRate] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalDeliveryHours] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalPickupHours] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalDeliveryCost] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalPickupCost] decimal(18,6) NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NOT NULL DEFAULT '',
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [GLLocationID] bigint NOT NULL DEFAULT 0,
+    [CreatedBy] bigint NOT NULL DEFAULT 0,
+    [LastUpdatedBy] bigint NOT NULL DEFAULT 0,
+    [CreatedDate] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [Printed] int NOT NULL DEFAULT 0,
+    [NetAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalTax] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [InvoiceID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_DriverRoute] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [DriverID] bigint NOT NULL DEFAULT 0,
+    [ManifestLineID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ItemNo] int NOT NULL DEFAULT 0,
+    [OrderPosition] int NOT NULL DEFAULT 0,
+    [LastUpdatedBy] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [TMS_FreightTypeProfile] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Name] nvarchar(255) NOT NULL DEFAULT '',
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [CommodityID] bigint NOT NULL DEFAULT 0,
+    [FreightTypeID] bigint NOT NULL DEFAULT 0,
+    [DGUNIDNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [DGClassID] bigint NOT NULL DEFAULT 0,
+    [DGPackGroupID] bigint NOT NULL DEFAULT 0,
+    [DGShippingDesc] nvarchar(255) NOT NULL DEFAULT '',
+    [Weight] decimal(18,6) NOT NULL DEFAULT 0,
+    [Length] decimal(18,6) NOT NULL DEFAULT 0,
+    [Width] decimal(18,6) NOT NULL DEFAULT 0,
+    [Height] decimal(18,6) NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [CreatedDate] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [LastUpdatedBy] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_GPSConsignment] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [GPSConsignmentID] nvarchar(255) NOT NULL DEFAULT '',
+    [GPSUnitID] nvarchar(255) NOT NULL DEFAULT '',
+    [GPSStatus] nvarchar(255) NOT NULL DEFAULT '',
+    [GPSText] nvarchar(max) NOT NULL DEFAULT '',
+    [GPSJobFound] int NOT NULL DEFAULT 0,
+    [GPSDateTime] datetime NULL,
+    [LANTAVIAJobFound] int NOT NULL DEFAULT 0,
+    [LANTAVIATrackingID] bigint NOT NULL DEFAULT 0,
+    [LANTAVIAConsignmentID] bigint NOT NULL DEFAULT 0,
+    [LANTAVIAManifestID] bigint NOT NULL DEFAULT 0,
+    [LANTAVIAChangedDate] datetime NULL,
+    [ICSGPSRequest] nvarchar(255) NOT NULL DEFAULT '',
+    [ICSGPSRequestDate] datetime NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [GPSFleetID] bigint NOT NULL DEFAULT 0,
+    [LANTAVIAFleetID] bigint NOT NULL DEFAULT 0,
+    [LANTAVIAUnitID] nvarchar(255) NOT NULL DEFAULT '',
+    [GPSVehicle] nvarchar(255) NOT NULL DEFAULT '',
+    [GPSDriver] nvarchar(255) NOT NULL DEFAULT '',
+    [LANTAVIAOrderPosition] int NOT NULL DEFAULT 0,
+    [GPSOrderPosition] int NOT NULL DEFAULT 0,
+    [Processed] int NOT NULL DEFAULT 0,
+    [ICSGPSSystemID] bigint NOT NULL DEFAULT 0,
+    [GPSStartTime] datetime NULL,
+    [GPSPickupTime] datetime NULL,
+    [GPSCompleteTime] datetime NULL,
+    [PODRequested] datetime NULL,
+    [PODObtained] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_GPSDriver] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DriverID] bigint NOT NULL DEFAULT 0,
+    [GPSDriverID] bigint NOT NULL DEFAULT 0,
+    [FleetID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ManifestActivity] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TypeID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [LastUpdated] datetime NULL,
+    [LastUpdatedBy] bigint NOT NULL DEFAULT 0,
+    [DurationDay] decimal(18,6) NOT NULL DEFAULT 0,
+    [DurationHour] decimal(18,6) NOT NULL DEFAULT 0,
+    [DurationMinute] decimal(18,6) NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [TMS_ManifestConsignmentCost] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [Cost] float NOT NULL DEFAULT 0,
+    [Override] int NOT NULL DEFAULT 0,
+    [DateUpdated] datetime NULL,
+    [ManifestRevenue] decimal(18,6) NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ManifestLineNotDeliveredReason] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ManifestLineID] bigint NOT NULL DEFAULT 0,
+    [ReasonID] bigint NOT NULL DEFAULT 0,
+    [ReasonNote] nvarchar(max) NOT NULL DEFAULT '',
+    [CreatedDateTime] datetime NULL,
+    [CreatedUserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ManifestTemplate] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Pickup_Monday] int NOT NULL DEFAULT 0,
+    [Pickup_Tuesday] int NOT NULL DEFAULT 0,
+    [Pickup_Wednesday] int NOT NULL DEFAULT 0,
+    [Pickup_Thursday] int NOT NULL DEFAULT 0,
+    [Pickup_Friday] int NOT NULL DEFAULT 0,
+    [Pickup_Saturday] int NOT NULL DEFAULT 0,
+    [Pickup_Sunday] int NOT NULL DEFAULT 0,
+    [AutoCreate] int NOT NULL DEFAULT 0,
+    [AutoCreate_StartDate] datetime NULL,
+    [AutoCreate_EndDate] datetime NULL,
+    [AutoCreate_DaysPriorToPickup] int NOT NULL DEFAULT 0,
+    [Code] nvarchar(255) NOT NULL DEFAULT '',
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [FromDepotID] bigint NOT NULL DEFAULT 0,
+    [ToDepotID] bigint NOT NULL DEFAULT 0,
+    [DeliveryRunID] bigint NOT NULL DEFAULT 0,
+    [RouteCodeID] bigint NOT NULL DEFAULT 0,
+    [VehicleTypeID] bigint NOT NULL DEFAULT 0,
+    [LoadTypeID] bigint NOT NULL DEFAULT 0,
+    [DriverID] bigint NOT NULL DEFAULT 0,
+    [FleetID] bigint NOT NULL DEFAULT 0,
+    [TruckID] bigint NOT NULL DEFAULT 0,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [SubcontractorID] bigint NOT NULL DEFAULT 0,
+    [CarrierID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ManifestTimes] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [TimeTypeID] bigint NOT NULL DEFAULT 0,
+    [EstStartTime] datetime NULL,
+    [EstEndTime] datetime NULL
+)
+GO
+
+CREATE TABLE [TMS_Odometer] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [FleetID] bigint NOT NULL DEFAULT 0,
+    [InstallDate] datetime NULL,
+    [InstallOdomKms] int NOT NULL DEFAULT 0,
+    [Offset] int NOT NULL DEFAULT 0,
+    [RetiredDate] datetime NULL,
+    [RetireOdomKms] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_OdometerReading] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [FleetID] bigint NOT NULL DEFAULT 0,
+    [ReadDate] datetime NULL,
+    [IndicatedOdomKms] int NOT NULL DEFAULT 0,
+    [ActualOdomKms] int NOT NULL DEFAULT 0,
+    [TypeID] bigint NOT NULL DEFAULT 0,
+    [DateEntered] datetime NULL,
+    [Confirmed] int NOT NULL DEFAULT 0,
+    [ReferenceID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_POD] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DriverID] bigint NOT NULL DEFAULT 0,
+    [DateSigned] datetime NULL,
+    [ReceivedBy] nvarchar(255) NOT NULL DEFAULT '',
+    [ConditionID] bigint NOT NULL DEFAULT 0,
+    [ConditionNote] nvarchar(max) NOT NULL DEFAULT '',
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [DateArrived] datetime NULL,
+    [PDAUID] nvarchar(255) NOT NULL DEFAULT '',
+    [PODReasonID] bigint NOT NULL DEFAULT 0,
+    [SignatureImage] varbinary(max) NULL,
+    [Lat] float NOT NULL DEFAULT 0,
+    [Long] float NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_POD_CNItemLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PODID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [CNItemLineID] bigint NOT NULL DEFAULT 0,
+    [ManifestLineID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_POP] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DriverID] bigint NOT NULL DEFAULT 0,
+    [ReasonID] bigint NOT NULL DEFAULT 0,
+    [ReasonNote] nvarchar(max) NOT NULL DEFAULT '',
+    [Lat] float NOT NULL DEFAULT 0,
+    [Long] float NOT NULL DEFAULT 0,
+    [Signature] varbinary(max) NULL,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [DateTime] datetime NULL,
+    [DateArrived] datetime NULL,
+    [ProcessedDatetime] datetime NULL,
+    [TransportPackageID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_POP_CNItemLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ManifestLineID] bigint NOT NULL DEFAULT 0,
+    [CNItemLineID] bigint NOT NULL DEFAULT 0,
+    [ReasonID] bigint NOT NULL DEFAULT 0,
+    [TailLiftOnPickupFlag] int NOT NULL DEFAULT 0,
+    [SideLoaderOnPickupFlag] int NOT NULL DEFAULT 0,
+    [ProcessedDatetime] datetime NULL,
+    [ReasonNote] nvarchar(max) NOT NULL DEFAULT '',
+    [POPID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_PreDeliveryConfirmation] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [SenderReceiverID] bigint NOT NULL DEFAULT 0,
+    [ManifestStartDate] datetime NULL,
+    [ManifestFinishDate] datetime NULL,
+    [ConsignmentDeliveryDate] datetime NULL,
+    [DateCreated] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [UpdatedByID] bigint NOT NULL DEFAULT 0,
+    [BookedWith] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [TMS_PreDeliveryConfirmationLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PreDeliveryConfirmationID] bigint NOT NULL DEFAULT 0,
+    [ReferenceTableID] bigint NOT NULL DEFAULT 0,
+    [ReferenceTableTypeID] bigint NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NOT NULL DEFAULT '',
+    [ConfirmResultID] bigint NOT NULL DEFAULT 0,
+    [ConfirmedDeliveryDate] datetime NULL,
+    [AttemptNumber] int NOT NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [ResultCode] nvarchar(255) NOT NULL DEFAULT '',
+    [ResultEnumValue] decimal(18,6) NOT NULL DEFAULT 0,
+    [DateInManifestRange] datetime NULL
+)
+GO
+
+CREATE TABLE [TMS_QAAnswer] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ReferenceType] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [DriverID] bigint NOT NULL DEFAULT 0,
+    [VehicleTypeID] bigint NOT NULL DEFAULT 0,
+    [FleetID] bigint NOT NULL DEFAULT 0,
+    [QuestionSetID] bigint NOT NULL DEFAULT 0,
+    [Latitude] float NOT NULL DEFAULT 0,
+    [Longitude] float NOT NULL DEFAULT 0,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [AnswerTime] datetime NULL,
+    [SignatureImage] varbinary(max) NULL,
+    [TripPlanID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_QAAnswerLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [QAAnswerID] bigint NOT NULL DEFAULT 0,
+    [QuestionSetLineID] bigint NOT NULL DEFAULT 0,
+    [QuestionSetLineNo] int NOT NULL DEFAULT 0,
+    [SpawnedFromQuestionID] bigint NOT NULL DEFAULT 0,
+    [QuestionID] bigint NOT NULL DEFAULT 0,
+    [Question] nvarchar(255) NOT NULL DEFAULT '',
+    [AnswerType] int NOT NULL DEFAULT 0,
+    [AnswerText] nvarchar(max) NOT NULL DEFAULT '',
+    [AnswerNumber] decimal(18,6) NOT NULL DEFAULT 0,
+    [DisplayOrder] int NOT NULL DEFAULT 0,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [LastUpdatedByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [AnswerReferenceID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_SubcontractorCommodity] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SubcontractorID] bigint NOT NULL DEFAULT 0,
+    [CommodityID] bigint NOT NULL DEFAULT 0,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [MinQuantity] float NOT NULL DEFAULT 0,
+    [MaxQuantity] float NOT NULL DEFAULT 0,
+    [PreferredCarrierFlag] int NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [EnteredDate] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [EnteredByID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_SubcontractorCommodityCombination] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SubcontractorCommodityID] bigint NOT NULL DEFAULT 0,
+    [CommodityID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_SubcontractorInvoiceUpload] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SubcontractorCode] nvarchar(255) NOT NULL DEFAULT '',
+    [InvoiceNo] nvarchar(255) NOT NULL DEFAULT '',
+    [UploadDateTime] datetime NULL,
+    [ManifestNo] nvarchar(255) NOT NULL DEFAULT '',
+    [ConsignmentNo] nvarchar(255) NOT NULL DEFAULT '',
+    [Charges] decimal(18,6) NOT NULL DEFAULT 0,
+    [Processed] int NOT NULL DEFAULT 0,
+    [Reversed] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_SubcontractorManifestImport] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SubcontractorCode] nvarchar(255) NOT NULL DEFAULT '',
+    [ManifestNo] nvarchar(255) NOT NULL DEFAULT '',
+    [InvoiceNo] nvarchar(255) NOT NULL DEFAULT '',
+    [Cost] decimal(18,6) NOT NULL DEFAULT 0,
+    [UploadDateTime] datetime NULL
+)
+GO
+
+CREATE TABLE [TMS_SubcontractorZoneLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SubcontractorZoneID] bigint NOT NULL DEFAULT 0,
+    [PostCodeID] bigint NOT NULL DEFAULT 0,
+    [DepotCode] nvarchar(255) NOT NULL DEFAULT '',
+    [SubcontractorID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_TransportPackage] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PackageNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [FromDepotID] bigint NOT NULL DEFAULT 0,
+    [ToDepotID] bigint NOT NULL DEFAULT 0,
+    [PickupAddressID] bigint NOT NULL DEFAULT 0,
+    [PickupAreaID] bigint NOT NULL DEFAULT 0,
+    [DestinationAddressID] bigint NOT NULL DEFAULT 0,
+    [DestinationAreaID] bigint NOT NULL DEFAULT 0,
+    [WhenCreated] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [ContainerID] bigint NOT NULL DEFAULT 0,
+    [PackageTypeID] bigint NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NOT NULL DEFAULT '',
+    [FleetID] bigint NOT NULL DEFAULT 0,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [PrintedFlag] int NOT NULL DEFAULT 0,
+    [DeliverAsPackage] int NOT NULL DEFAULT 0,
+    [ExternalCommodityID] bigint NOT NULL DEFAULT 0,
+    [BookingReference] nvarchar(255) NOT NULL DEFAULT '',
+    [CNItemLineID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_TransportPackageAudit] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TransportPackageID] bigint NOT NULL DEFAULT 0,
+    [ActionID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [CNItemLineID] bigint NOT NULL DEFAULT 0,
+    [DateChanged] datetime NULL,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [DepotID] bigint NOT NULL DEFAULT 0,
+    [SourceID] bigint NOT NULL DEFAULT 0,
+    [WebUserID] bigint NOT NULL DEFAULT 0,
+    [VersionNumber] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [TMS_TransportPackageLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CNItemLineID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [PrevPlanningID] bigint NOT NULL DEFAULT 0,
+    [IsScanned] int NOT NULL DEFAULT 0,
+    [TransportPackageID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_TransportPackageManifestLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TransportPackageID] bigint NOT NULL DEFAULT 0,
+    [ManifestLineID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [CNItemLineID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WebConsignmentField] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [WebUserID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentFieldID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+-- The orders, purchases, creditor invoices and warehouse charges that the transport classes read and write.
+CREATE TABLE [CRM_Notes] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AssignedToUserID] bigint NOT NULL DEFAULT 0,
+    [CategoryID] bigint NOT NULL DEFAULT 0,
+    [CodeID] bigint NOT NULL DEFAULT 0,
+    [CompletionDate] datetime NULL,
+    [Contact] nvarchar(255) NOT NULL DEFAULT '',
+    [CreatedByUserID] bigint NOT NULL DEFAULT 0,
+    [CreatedDateTime] datetime NULL,
+    [CreditorID] bigint NOT NULL DEFAULT 0,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [Detail] nvarchar(255) NOT NULL DEFAULT '',
+    [DocReferenceID] bigint NOT NULL DEFAULT 0,
+    [DocReferenceType] int NOT NULL DEFAULT 0,
+    [FollowupDate] datetime NULL,
+    [IsProspect] int NOT NULL DEFAULT 0,
+    [LastReminder] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [LastUpdatedByUserID] bigint NOT NULL DEFAULT 0,
+    [ManagerID] bigint NOT NULL DEFAULT 0,
+    [NextDueDate] datetime NULL,
+    [NotesTypeID] bigint NOT NULL DEFAULT 0,
+    [PreviousTaskID] bigint NOT NULL DEFAULT 0,
+    [ProgressionStatusID] bigint NOT NULL DEFAULT 0,
+    [ProspectID] bigint NOT NULL DEFAULT 0,
+    [RecurrenceFlag] int NOT NULL DEFAULT 0,
+    [RecurrenceInterval] int NOT NULL DEFAULT 0,
+    [RecurrenceIntervalID] bigint NOT NULL DEFAULT 0,
+    [Reference] nvarchar(255) NOT NULL DEFAULT '',
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [TxnDate] datetime NULL,
+    [TxnNo] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [FMS_CreditorInvoice] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AdjustNoteFlag] int NOT NULL DEFAULT 0,
+    [AdjustNoteInvoiceID] bigint NOT NULL DEFAULT 0,
+    [ApprovedbyID] bigint NOT NULL DEFAULT 0,
+    [BasCategoryID] bigint NOT NULL DEFAULT 0,
+    [BasGSTFreeAmount] float NOT NULL DEFAULT 0,
+    [CreditorID] bigint NOT NULL DEFAULT 0,
+    [CurrencyID] bigint NOT NULL DEFAULT 0,
+    [Discount] float NOT NULL DEFAULT 0,
+    [DocReferenceID] bigint NOT NULL DEFAULT 0,
+    [DocReferenceTypeID] bigint NOT NULL DEFAULT 0,
+    [DoNotApplyTax] int NOT NULL DEFAULT 0,
+    [DoNotBackCalcTax] int NOT NULL DEFAULT 0,
+    [DueDate] datetime NULL,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [ExchangeRate] float NOT NULL DEFAULT 0,
+    [FlagField1] int NOT NULL DEFAULT 0,
+    [FlagField2] int NOT NULL DEFAULT 0,
+    [FlagField3] int NOT NULL DEFAULT 0,
+    [GLPeriodID] bigint NOT NULL DEFAULT 0,
+    [GrossAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [InvoiceDate] datetime NULL,
+    [InvoiceDoc] nvarchar(255) NOT NULL DEFAULT '',
+    [InvoiceNo] nvarchar(255) NOT NULL DEFAULT '',
+    [InvoicePrinted] int NOT NULL DEFAULT 0,
+    [InvoiceRef] nvarchar(255) NOT NULL DEFAULT '',
+    [InvoiceUpdated] int NOT NULL DEFAULT 0,
+    [IsDistributed] int NOT NULL DEFAULT 0,
+    [IsNegativeGSTFree] int NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUpdatedByID] bigint NOT NULL DEFAULT 0,
+    [NettAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NOT NULL DEFAULT '',
+    [NumField1] float NOT NULL DEFAULT 0,
+    [NumField2] float NOT NULL DEFAULT 0,
+    [PaymentApprovedFlag] int NOT NULL DEFAULT 0,
+    [PaymentHoldID] bigint NOT NULL DEFAULT 0,
+    [PurchaseCreditID] bigint NOT NULL DEFAULT 0,
+    [PurchaseOrderID] bigint NOT NULL DEFAULT 0,
+    [PurchaseOrderNo_FreeText] nvarchar(max) NOT NULL DEFAULT '',
+    [RecipientCreated] bigint NOT NULL DEFAULT 0,
+    [ReconciliatedFlag] int NOT NULL DEFAULT 0,
+    [Reference] nvarchar(255) NOT NULL DEFAULT '',
+    [SenderReceiverID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [TaxAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [TextField1] nvarchar(255) NOT NULL DEFAULT '',
+    [TextField2] nvarchar(255) NOT NULL DEFAULT '',
+    [WhenApproved] datetime NULL
+)
+GO
+
+CREATE TABLE [FMS_CreditorInvoiceManifest] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Amount] decimal(18,6) NOT NULL DEFAULT 0,
+    [CreditorInvoiceID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PurchaseOrder] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [OrderNo] nvarchar(255) NOT NULL DEFAULT '',
+    [SupplierSenderReceiverID] bigint NOT NULL DEFAULT 0,
+    [SupplierID] bigint NOT NULL DEFAULT 0,
+    [OrderTypeID] bigint NOT NULL DEFAULT 0,
+    [BackOrderNo] nvarchar(255) NOT NULL DEFAULT '',
+    [CurrencyID] bigint NOT NULL DEFAULT 0,
+    [SupplierName] nvarchar(255) NOT NULL DEFAULT '',
+    [ReceiverName] nvarchar(255) NOT NULL DEFAULT '',
+    [PrintedFlag] int NOT NULL DEFAULT 0,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [OrderDate] datetime NULL,
+    [SupplierContact] nvarchar(255) NOT NULL DEFAULT '',
+    [SupplierTelephone] nvarchar(255) NOT NULL DEFAULT '',
+    [SupplierFax] nvarchar(255) NOT NULL DEFAULT '',
+    [ReceiverContact] nvarchar(255) NOT NULL DEFAULT '',
+    [DateWanted] datetime NULL,
+    [Reference] nvarchar(255) NOT NULL DEFAULT '',
+    [DeliveryDocketNo] nvarchar(255) NOT NULL DEFAULT '',
+    [AuthorisedByID] bigint NOT NULL DEFAULT 0,
+    [Instructions] nvarchar(max) NOT NULL DEFAULT '',
+    [SubTotal] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalExtraCharges] float NOT NULL DEFAULT 0,
+    [Tax] float NOT NULL DEFAULT 0,
+    [TotalAmount] float NOT NULL DEFAULT 0,
+    [OrderNotes] nvarchar(max) NOT NULL DEFAULT '',
+    [SalesOrderID] bigint NOT NULL DEFAULT 0,
+    [AllowBackorderFlag] int NOT NULL DEFAULT 0,
+    [PrincipalID] bigint NOT NULL DEFAULT 0,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [ReceiptDate] datetime NULL,
+    [ReceiptedByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdatedByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [ActualReceiptDate] datetime NULL,
+    [ReceiptNotes] nvarchar(max) NOT NULL DEFAULT '',
+    [IncotermID] bigint NOT NULL DEFAULT 0,
+    [BuyExchangeRateOrig] float NOT NULL DEFAULT 0,
+    [BuyExchangeRate] float NOT NULL DEFAULT 0,
+    [OrigCurrencyID] bigint NOT NULL DEFAULT 0,
+    [SupplierManFlag] int NOT NULL DEFAULT 0,
+    [SupplierAddressID] bigint NOT NULL DEFAULT 0,
+    [ReceiverManFlag] int NOT NULL DEFAULT 0,
+    [ReceiverAddressID] bigint NOT NULL DEFAULT 0,
+    [ReceiverTelephone] nvarchar(255) NOT NULL DEFAULT '',
+    [AllowEarlyFlag] int NOT NULL DEFAULT 0,
+    [ShipVia] nvarchar(255) NOT NULL DEFAULT '',
+    [CustomerOrderID] bigint NOT NULL DEFAULT 0,
+    [FinancialStatusID] bigint NOT NULL DEFAULT 0,
+    [ETADate] datetime NULL,
+    [LocalSubTotal] float NOT NULL DEFAULT 0,
+    [LocalTotalExtraCharges] float NOT NULL DEFAULT 0,
+    [LocalTax] float NOT NULL DEFAULT 0,
+    [LocalTotalAmount] float NOT NULL DEFAULT 0,
+    [ChargeZoneID] bigint NOT NULL DEFAULT 0,
+    [OverseasOrder] int NOT NULL DEFAULT 0,
+    [InvoiceID] bigint NOT NULL DEFAULT 0,
+    [MaxNumberUsed] int NOT NULL DEFAULT 0,
+    [ExtMovementFlag] int NOT NULL DEFAULT 0,
+    [ExportedDate] datetime NULL,
+    [CostsNotUpdated] int NOT NULL DEFAULT 0,
+    [CostPort] nvarchar(255) NOT NULL DEFAULT '',
+    [PaymentTermsID] bigint NOT NULL DEFAULT 0,
+    [IsReCalcExchangeRate] int NOT NULL DEFAULT 0,
+    [ExpectedCartons] decimal(18,6) NOT NULL DEFAULT 0,
+    [AllowReceiptByCarton] int NOT NULL DEFAULT 0,
+    [TotalCartons] int NOT NULL DEFAULT 0,
+    [StockReportedFlag] int NOT NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [PostProcessed] nvarchar(255) NOT NULL DEFAULT '',
+    [UpdateDateTimeOffset] datetime NULL,
+    [AssignedToID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PurchaseOrderCostUpdate] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [UpdateNo] nvarchar(255) NOT NULL DEFAULT '',
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [DateEntered] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [StatusID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PurchaseOrderCostUpdateExtraCharges] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PurchaseOrderCostUpdateID] bigint NOT NULL DEFAULT 0,
+    [CreditorInvoiceID] bigint NOT NULL DEFAULT 0,
+    [ExtraChargeID] bigint NOT NULL DEFAULT 0,
+    [ChargeAmount] float NOT NULL DEFAULT 0,
+    [ApportionMethodID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PurchaseOrderCostUpdateLineExtraCharge] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PurchaseOrderCostUpdateID] bigint NOT NULL DEFAULT 0,
+    [PurchaseOrderLineID] bigint NOT NULL DEFAULT 0,
+    [PurchaseOrderID] bigint NOT NULL DEFAULT 0,
+    [ProductCost] float NOT NULL DEFAULT 0,
+    [ExtraChargeID] bigint NOT NULL DEFAULT 0,
+    [ManualOverrideFlag] int NOT NULL DEFAULT 0,
+    [ProductCostPerc] float NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PurchaseOrderExtraCharges] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PurchaseOrderID] bigint NOT NULL DEFAULT 0,
+    [ChargeID] bigint NOT NULL DEFAULT 0,
+    [Comment] nvarchar(max) NOT NULL DEFAULT '',
+    [ChargePriority] int NOT NULL DEFAULT 0,
+    [ChargeQuantity] int NOT NULL DEFAULT 0,
+    [ChargeTaxID] bigint NOT NULL DEFAULT 0,
+    [TaxRate] float NOT NULL DEFAULT 0,
+    [Tax] float NOT NULL DEFAULT 0,
+    [ChargeTotal] float NOT NULL DEFAULT 0,
+    [ManualOverride] int NOT NULL DEFAULT 0,
+    [ChargeRate] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargeUOMID] bigint NOT NULL DEFAULT 0,
+    [ProductGroupID] bigint NOT NULL DEFAULT 0,
+    [LocalChargeTotal] float NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PurchaseOrderLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PurchaseOrderID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [QtyOrdered] float NOT NULL DEFAULT 0,
+    [ProductUOMID] bigint NOT NULL DEFAULT 0,
+    [SOHQtyOrdered] float NOT NULL DEFAULT 0,
+    [QtyConfirmed] float NOT NULL DEFAULT 0,
+    [SOHQtyConfirmed] float NOT NULL DEFAULT 0,
+    [QtyReceived] float NOT NULL DEFAULT 0,
+    [SOHQtyReceived] float NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NOT NULL DEFAULT '',
+    [OriginalDate] datetime NULL,
+    [ShippingDate] datetime NULL,
+    [LineStatusID] bigint NOT NULL DEFAULT 0,
+    [ETADate] datetime NULL,
+    [PurchaseCategoryID] bigint NOT NULL DEFAULT 0,
+    [CustomerOrderID] bigint NOT NULL DEFAULT 0,
+    [ManufactJobID] bigint NOT NULL DEFAULT 0,
+    [UnitCost] float NOT NULL DEFAULT 0,
+    [OrigUnitCost] float NOT NULL DEFAULT 0,
+    [OrigPurchaseOrderLineID] bigint NOT NULL DEFAULT 0,
+    [LineExtendedCost] float NOT NULL DEFAULT 0,
+    [Tax] float NOT NULL DEFAULT 0,
+    [LineTotal] float NOT NULL DEFAULT 0,
+    [TaxID] bigint NOT NULL DEFAULT 0,
+    [JobExtMovementID] bigint NOT NULL DEFAULT 0,
+    [LocalUnitCost] float NOT NULL DEFAULT 0,
+    [LocalExtendedCost] float NOT NULL DEFAULT 0,
+    [QtyBackOrder] float NOT NULL DEFAULT 0,
+    [ExciseID] bigint NOT NULL DEFAULT 0,
+    [ExciseUnit] float NOT NULL DEFAULT 0,
+    [ExciseRate] float NOT NULL DEFAULT 0,
+    [ManualPrice] int NOT NULL DEFAULT 0,
+    [BatchCardID] bigint NOT NULL DEFAULT 0,
+    [PromotionPriceID] bigint NOT NULL DEFAULT 0,
+    [PurchaseRequestLineID] bigint NOT NULL DEFAULT 0,
+    [PromoDiscValue] float NOT NULL DEFAULT 0,
+    [CurrentStockOnHand] float NOT NULL DEFAULT 0,
+    [ServiceJobID] bigint NOT NULL DEFAULT 0,
+    [LocalLandedUnitCost] decimal(18,6) NOT NULL DEFAULT 0,
+    [SalesOrderID] bigint NOT NULL DEFAULT 0,
+    [PackageTypeID] bigint NOT NULL DEFAULT 0,
+    [ImportDutyPct] float NOT NULL DEFAULT 0,
+    [PurchaseFreightPct] float NOT NULL DEFAULT 0,
+    [ImportDutyAmtLocal] float NOT NULL DEFAULT 0,
+    [PurchaseFreightAmtLocal] float NOT NULL DEFAULT 0,
+    [LineNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [SpecialPriceFlag] int NOT NULL DEFAULT 0,
+    [DiscountAmount] float NOT NULL DEFAULT 0,
+    [DiscountPerc] float NOT NULL DEFAULT 0,
+    [DiscountedUnitCost] float NOT NULL DEFAULT 0,
+    [ProductDesc] nvarchar(255) NOT NULL DEFAULT '',
+    [WarehouseStockOnHand] decimal(18,6) NOT NULL DEFAULT 0,
+    [Batched] int NOT NULL DEFAULT 0,
+    [GUID] nvarchar(50) NOT NULL DEFAULT '',
+    [StockOrderID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SalesOrder] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [OrderNo] nvarchar(255) NOT NULL DEFAULT '',
+    [BackOrderNo] nvarchar(255) NOT NULL DEFAULT '',
+    [CustomerReference] nvarchar(255) NOT NULL DEFAULT '',
+    [OrderDate] datetime NULL,
+    [CustomerID] bigint NOT NULL DEFAULT 0,
+    [ProspectID] bigint NOT NULL DEFAULT 0,
+    [EmployeeID] bigint NOT NULL DEFAULT 0,
+    [CustomerPickupFlag] int NOT NULL DEFAULT 0,
+    [DestinationID] bigint NOT NULL DEFAULT 0,
+    [DestinationManAddress] int NOT NULL DEFAULT 0,
+    [DestinationAddressID] bigint NOT NULL DEFAULT 0,
+    [DestinationAreaID] bigint NOT NULL DEFAULT 0,
+    [DestinationName] nvarchar(255) NOT NULL DEFAULT '',
+    [DestinationContactName] nvarchar(255) NOT NULL DEFAULT '',
+    [DestinationTelephoneNo] nvarchar(255) NOT NULL DEFAULT '',
+    [DeliveryDate] datetime NULL,
+    [DeliveryTimeFrom] datetime NULL,
+    [DeliveryTimeTo] datetime NULL,
+    [DeliveryFlag] int NOT NULL DEFAULT 0,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [DispatchBinID] bigint NOT NULL DEFAULT 0,
+    [OperationalStatusID] bigint NOT NULL DEFAULT 0,
+    [FinancialStatusID] bigint NOT NULL DEFAULT 0,
+    [OrderPrinted] int NOT NULL DEFAULT 0,
+    [DespatchDockedPrinted] int NOT NULL DEFAULT 0,
+    [SubTotal] float NOT NULL DEFAULT 0,
+    [TotalExtraCharges] float NOT NULL DEFAULT 0,
+    [Tax] float NOT NULL DEFAULT 0,
+    [TotalAmount] float NOT NULL DEFAULT 0,
+    [LocalSubTotal] float NOT NULL DEFAULT 0,
+    [LocalTotalExtraCharges] float NOT NULL DEFAULT 0,
+    [LocalTax] float NOT NULL DEFAULT 0,
+    [LocalTotalAmount] float NOT NULL DEFAULT 0,
+    [ExciseDutyAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [IsExciseExempt] int NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [ChargeZoneID] bigint NOT NULL DEFAULT 0,
+    [DeliveryRunID] bigint NOT NULL DEFAULT 0,
+    [DateEntered] datetime NULL,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [SalesmanID] bigint NOT NULL DEFAULT 0,
+    [SalesAreaID] bigint NOT NULL DEFAULT 0,
+    [TaxExemptFlag] int NOT NULL DEFAULT 0,
+    [TaxExempt] nvarchar(255) NOT NULL DEFAULT '',
+    [InvoiceID] bigint NOT NULL DEFAULT 0,
+    [CarrierID] bigint NOT NULL DEFAULT 0,
+    [CreditStock] int NOT NULL DEFAULT 0,
+    [IsDirectInvoice] int NOT NULL DEFAULT 0,
+    [IsCreditNote] int NOT NULL DEFAULT 0,
+    [QuoteID] bigint NOT NULL DEFAULT 0,
+    [CreditInvoiceID] bigint NOT NULL DEFAULT 0,
+    [CreditReasonID] bigint NOT NULL DEFAULT 0,
+    [Instructions] nvarchar(max) NOT NULL DEFAULT '',
+    [DespatchDate] datetime NULL,
+    [InvoiceDate] datetime NULL,
+    [TaxTypeID] bigint NOT NULL DEFAULT 0,
+    [SalesOrderID] bigint NOT NULL DEFAULT 0,
+    [AllowPartialBackorders] int NOT NULL DEFAULT 0,
+    [DeliveryRequired] int NOT NULL DEFAULT 0,
+    [AssignedToID] bigint NOT NULL DEFAULT 0,
+    [Operator] nvarchar(255) NOT NULL DEFAULT '',
+    [DespatchedByID] bigint NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NOT NULL DEFAULT '',
+    [NumField1] bigint NOT NULL DEFAULT 0,
+    [NumField2] bigint NOT NULL DEFAULT 0,
+    [FlagField1] int NOT NULL DEFAULT 0,
+    [FlagField2] int NOT NULL DEFAULT 0,
+    [ConsignmentReference] nvarchar(255) NOT NULL DEFAULT '',
+    [BulkPickSlipID] bigint NOT NULL DEFAULT 0,
+    [TextField1] nvarchar(255) NOT NULL DEFAULT '',
+    [TextField2] nvarchar(255) NOT NULL DEFAULT '',
+    [TextField3] nvarchar(255) NOT NULL DEFAULT '',
+    [SubcontractorID] bigint NOT NULL DEFAULT 0,
+    [TransportModeID] bigint NOT NULL DEFAULT 0,
+    [ReceiverPort] nvarchar(255) NOT NULL DEFAULT '',
+    [TotalCartons] decimal(18,6) NOT NULL DEFAULT 0,
+    [WeighbridgeDocket] nvarchar(255) NOT NULL DEFAULT '',
+    [IsImported] int NOT NULL DEFAULT 0,
+    [OrderTypeID] bigint NOT NULL DEFAULT 0,
+    [MFGWarehouseID] bigint NOT NULL DEFAULT 0,
+    [ProFormaInvoiceID] bigint NOT NULL DEFAULT 0,
+    [ExportedDate] datetime NULL,
+    [OrderChangedDate] datetime NULL,
+    [ManCustomerName] nvarchar(255) NOT NULL DEFAULT '',
+    [ManCustomerAddress] nvarchar(255) NOT NULL DEFAULT '',
+    [ManCustomerContact] nvarchar(255) NOT NULL DEFAULT '',
+    [MaxNumberUsed] int NOT NULL DEFAULT 0,
+    [ExternalConsignmentNo] nvarchar(255) NOT NULL DEFAULT '',
+    [OrderSourceID] bigint NOT NULL DEFAULT 0,
+    [IncotermID] bigint NOT NULL DEFAULT 0,
+    [IndentPurchaseOrderID] bigint NOT NULL DEFAULT 0,
+    [ExternalID] nvarchar(255) NOT NULL DEFAULT '',
+    [CurrencyID] bigint NOT NULL DEFAULT 0,
+    [ExchangeRate] decimal(18,6) NOT NULL DEFAULT 0,
+    [Reference] nvarchar(255) NOT NULL DEFAULT '',
+    [AllowReceiptByCarton] int NOT NULL DEFAULT 0,
+    [ActualDespatchDate] datetime NULL,
+    [StockReOrderID] bigint NOT NULL DEFAULT 0,
+    [WebUserID] bigint NOT NULL DEFAULT 0,
+    [ManCustAddressFlag] int NOT NULL DEFAULT 0,
+    [TemplateID] bigint NOT NULL DEFAULT 0,
+    [CarrierLabelFileName] nvarchar(255) NOT NULL DEFAULT '',
+    [BoxNumber] int NOT NULL DEFAULT 0,
+    [SourceID] bigint NOT NULL DEFAULT 0,
+    [ServiceID] bigint NOT NULL DEFAULT 0,
+    [OrderLinesTypeID] bigint NOT NULL DEFAULT 0,
+    [FreightCost] decimal(18,6) NOT NULL DEFAULT 0,
+    [IsTransfer] int NOT NULL DEFAULT 0,
+    [GUID] nvarchar(50) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [SalesOrderBulkSlip] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DateCreated] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [CustomerID] bigint NOT NULL DEFAULT 0,
+    [DateWanted] datetime NULL,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [PrintNumber] int NOT NULL DEFAULT 0,
+    [PrintNeededFlag] int NOT NULL DEFAULT 0,
+    [ManifestCounter] int NOT NULL DEFAULT 0,
+    [ShortPickFlag] int NOT NULL DEFAULT 0,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [WarehouseAreaID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [CarrierID] bigint NOT NULL DEFAULT 0,
+    [LinesTypeID] bigint NOT NULL DEFAULT 0,
+    [AssignedToID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [SlipNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [SalesOrderLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [QtyShipped] float NOT NULL DEFAULT 0,
+    [TaxID] bigint NOT NULL DEFAULT 0,
+    [LineNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [QtyOrdered] float NOT NULL DEFAULT 0,
+    [BackOrderQty] float NOT NULL DEFAULT 0,
+    [UnitPrice] decimal(18,6) NOT NULL DEFAULT 0,
+    [LineExtension] float NOT NULL DEFAULT 0,
+    [DiscountAmount] float NOT NULL DEFAULT 0,
+    [Tax] float NOT NULL DEFAULT 0,
+    [LineTotal] float NOT NULL DEFAULT 0,
+    [Comment] nvarchar(max) NOT NULL DEFAULT '',
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [DespatchDate] datetime NULL,
+    [SOHQtyShipped] float NOT NULL DEFAULT 0,
+    [SOHQtyOrdered] float NOT NULL DEFAULT 0,
+    [PurchaseOrderLineID] bigint NOT NULL DEFAULT 0,
+    [NonInventory] int NOT NULL DEFAULT 0,
+    [SalesOrderID] bigint NOT NULL DEFAULT 0,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [ProductUOMID] bigint NOT NULL DEFAULT 0,
+    [UnitCost] float NOT NULL DEFAULT 0,
+    [ExciseID] bigint NOT NULL DEFAULT 0,
+    [ExciseUnit] float NOT NULL DEFAULT 0,
+    [ExciseRate] float NOT NULL DEFAULT 0,
+    [TaxRate] float NOT NULL DEFAULT 0,
+    [SOHQuantity] float NOT NULL DEFAULT 0,
+    [DiscPercentage] float NOT NULL DEFAULT 0,
+    [UnitPriceInclTax] decimal(18,6) NOT NULL DEFAULT 0,
+    [ManualPrice] int NOT NULL DEFAULT 0,
+    [CataloguePrice] int NOT NULL DEFAULT 0,
+    [ManualCost] int NOT NULL DEFAULT 0,
+    [Tint] nvarchar(255) NOT NULL DEFAULT '',
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ExternalConsignmentReference] nvarchar(255) NOT NULL DEFAULT '',
+    [UnitPriceDiscPerc] decimal(18,6) NOT NULL DEFAULT 0,
+    [SystemPrice] decimal(18,6) NOT NULL DEFAULT 0,
+    [KiloPriced] int NOT NULL DEFAULT 0,
+    [TotalWeightEntered] int NOT NULL DEFAULT 0,
+    [TotalWeight] decimal(18,6) NOT NULL DEFAULT 0,
+    [PromotionPriceID] bigint NOT NULL DEFAULT 0,
+    [LineTypeID] bigint NOT NULL DEFAULT 0,
+    [LineCompleted] int NOT NULL DEFAULT 0,
+    [OrigSalesOrderLineID] bigint NOT NULL DEFAULT 0,
+    [ProductDesc] nvarchar(255) NOT NULL DEFAULT '',
+    [LocalUnitPrice] decimal(18,6) NOT NULL DEFAULT 0,
+    [LocalLineExtension] float NOT NULL DEFAULT 0,
+    [InvoiceLineID] bigint NOT NULL DEFAULT 0,
+    [ConsolidPickingSlipID] bigint NOT NULL DEFAULT 0,
+    [OnCostFreight] float NOT NULL DEFAULT 0,
+    [TotalVolume] decimal(18,6) NOT NULL DEFAULT 0,
+    [PricingEffectiveID] bigint NOT NULL DEFAULT 0,
+    [GUID] nvarchar(50) NOT NULL DEFAULT '',
+    [DGClassID] bigint NOT NULL DEFAULT 0,
+    [DGSubClassID] bigint NOT NULL DEFAULT 0,
+    [DGPackGroupID] bigint NOT NULL DEFAULT 0,
+    [DGUNIDNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [DGEPGNumber] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [StockOrder] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [OrderNo] nvarchar(255) NOT NULL DEFAULT '',
+    [PrincipalID] bigint NOT NULL DEFAULT 0,
+    [PrincipalManFlag] int NOT NULL DEFAULT 0,
+    [PrincipalSenderID] bigint NOT NULL DEFAULT 0,
+    [PrincipalAddressID] bigint NOT NULL DEFAULT 0,
+    [SupplierID] bigint NOT NULL DEFAULT 0,
+    [SupplierManFlag] int NOT NULL DEFAULT 0,
+    [SupplierAddressID] bigint NOT NULL DEFAULT 0,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [ReceiverManFlag] int NOT NULL DEFAULT 0,
+    [ReceiverAddressID] bigint NOT NULL DEFAULT 0,
+    [OrderDate] datetime NULL,
+    [DateWanted] datetime NULL,
+    [CustomerOrderID] bigint NOT NULL DEFAULT 0,
+    [OrderTypeID] bigint NOT NULL DEFAULT 0,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [PrintedFlag] int NOT NULL DEFAULT 0,
+    [CurrencyID] bigint NOT NULL DEFAULT 0,
+    [BuyExchangeRate] float NOT NULL DEFAULT 0,
+    [SellExchangeRate] float NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [FinancialStatusID] bigint NOT NULL DEFAULT 0,
+    [ETADate] datetime NULL,
+    [ReceiptDate] datetime NULL,
+    [ReceiptedByID] bigint NOT NULL DEFAULT 0,
+    [SubTotal] float NOT NULL DEFAULT 0,
+    [TotalExtraCharges] float NOT NULL DEFAULT 0,
+    [Tax] float NOT NULL DEFAULT 0,
+    [TotalAmount] float NOT NULL DEFAULT 0,
+    [ChargeZoneID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [DateEntered] datetime NULL,
+    [OverseasOrder] int NOT NULL DEFAULT 0,
+    [AssignedToID] bigint NOT NULL DEFAULT 0,
+    [ImportedFlag] int NOT NULL DEFAULT 0,
+    [RequiresPickup] int NOT NULL DEFAULT 0,
+    [BackOrderNo] nvarchar(255) NOT NULL DEFAULT '',
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ChargeTypeID] bigint NOT NULL DEFAULT 0,
+    [PrincipalName] nvarchar(255) NOT NULL DEFAULT '',
+    [PrincipalContact] nvarchar(255) NOT NULL DEFAULT '',
+    [PrincipalTelephone] nvarchar(255) NOT NULL DEFAULT '',
+    [PrincipalFax] nvarchar(255) NOT NULL DEFAULT '',
+    [SupplierName] nvarchar(255) NOT NULL DEFAULT '',
+    [SupplierContact] nvarchar(255) NOT NULL DEFAULT '',
+    [SupplierTelephone] nvarchar(255) NOT NULL DEFAULT '',
+    [SupplierFax] nvarchar(255) NOT NULL DEFAULT '',
+    [ReceiverName] nvarchar(255) NOT NULL DEFAULT '',
+    [ReceiverContact] nvarchar(255) NOT NULL DEFAULT '',
+    [ReceiverTelephone] nvarchar(255) NOT NULL DEFAULT '',
+    [AllowEarlyFlag] int NOT NULL DEFAULT 0,
+    [AllowPartialFlag] int NOT NULL DEFAULT 0,
+    [ShipVia] nvarchar(255) NOT NULL DEFAULT '',
+    [Reference] nvarchar(255) NOT NULL DEFAULT '',
+    [Instructions] nvarchar(max) NOT NULL DEFAULT '',
+    [OrderNotes] nvarchar(max) NOT NULL DEFAULT '',
+    [DeliveryDocketNo] nvarchar(255) NOT NULL DEFAULT '',
+    [ReceiptNotes] nvarchar(max) NOT NULL DEFAULT '',
+    [SupplierInvoiceNo] nvarchar(255) NOT NULL DEFAULT '',
+    [JobReference] nvarchar(255) NOT NULL DEFAULT '',
+    [CustomerReference] nvarchar(255) NOT NULL DEFAULT '',
+    [AllItemsScanned] int NOT NULL DEFAULT 0,
+    [IsStockReturn] int NOT NULL DEFAULT 0,
+    [CustomerDocRef] nvarchar(255) NOT NULL DEFAULT '',
+    [ReleaseForReceipt] int NOT NULL DEFAULT 0,
+    [CreatedFromCustomerOrder] int NOT NULL DEFAULT 0,
+    [ExternalOrderType] nvarchar(255) NOT NULL DEFAULT '',
+    [PrincipalWHCode] nvarchar(255) NOT NULL DEFAULT '',
+    [ExternalInvoiceStatus] nvarchar(255) NOT NULL DEFAULT '',
+    [UserDefined1] nvarchar(255) NOT NULL DEFAULT '',
+    [UserDefined2] nvarchar(255) NOT NULL DEFAULT '',
+    [UserDefined3] nvarchar(255) NOT NULL DEFAULT '',
+    [PickupNotificationSent] int NOT NULL DEFAULT 0,
+    [PickupDate] datetime NULL,
+    [HaveEmailedFlag] int NOT NULL DEFAULT 0,
+    [IsTransfer] int NOT NULL DEFAULT 0,
+    [GradeID] bigint NOT NULL DEFAULT 0,
+    [WebUserID] bigint NOT NULL DEFAULT 0,
+    [EDIResponsePrincipalWH] nvarchar(100) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [StockOrderExtraCharges] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockOrderID] bigint NOT NULL DEFAULT 0,
+    [ChargeID] bigint NOT NULL DEFAULT 0,
+    [ChargePriority] int NOT NULL DEFAULT 0,
+    [ChargeQuantity] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargeTaxID] bigint NOT NULL DEFAULT 0,
+    [TaxRate] float NOT NULL DEFAULT 0,
+    [Tax] float NOT NULL DEFAULT 0,
+    [ChargeTotal] float NOT NULL DEFAULT 0,
+    [ManualOverride] int NOT NULL DEFAULT 0,
+    [ChargeRate] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargeUOMID] bigint NOT NULL DEFAULT 0,
+    [ProductGroupID] bigint NOT NULL DEFAULT 0,
+    [AutoPopulated] int NOT NULL DEFAULT 0,
+    [Comment] nvarchar(max) NOT NULL DEFAULT '',
+    [AutoPopulatedByContext] int NOT NULL DEFAULT 0,
+    [AutoPopulatedLinkID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StockOrderLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockOrderID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [QtyOrdered] float NOT NULL DEFAULT 0,
+    [ProductUOMID] bigint NOT NULL DEFAULT 0,
+    [SOHQtyOrdered] float NOT NULL DEFAULT 0,
+    [QtyConfirmed] float NOT NULL DEFAULT 0,
+    [SOHQtyConfirmed] float NOT NULL DEFAULT 0,
+    [QtyReceived] float NOT NULL DEFAULT 0,
+    [SOHQtyReceived] float NOT NULL DEFAULT 0,
+    [OriginalDate] datetime NULL,
+    [ShippingDate] datetime NULL,
+    [LineStatusID] bigint NOT NULL DEFAULT 0,
+    [ETADate] datetime NULL,
+    [CustomerOrderID] bigint NOT NULL DEFAULT 0,
+    [UnitCost] float NOT NULL DEFAULT 0,
+    [JobNoID] bigint NOT NULL DEFAULT 0,
+    [OrigStockOrderLineID] bigint NOT NULL DEFAULT 0,
+    [ServiceQuantity] float NOT NULL DEFAULT 0,
+    [ServiceID] bigint NOT NULL DEFAULT 0,
+    [ServiceRate] float NOT NULL DEFAULT 0,
+    [FixedServiceAmount] float NOT NULL DEFAULT 0,
+    [ServiceUOMID] bigint NOT NULL DEFAULT 0,
+    [LineExtendedCost] float NOT NULL DEFAULT 0,
+    [Tax] float NOT NULL DEFAULT 0,
+    [LineTotal] float NOT NULL DEFAULT 0,
+    [TaxID] bigint NOT NULL DEFAULT 0,
+    [GMPurchaseOrderID] bigint NOT NULL DEFAULT 0,
+    [CustomerOrderedQty] decimal(18,6) NOT NULL DEFAULT 0,
+    [ManualOverride] int NOT NULL DEFAULT 0,
+    [UnitSell] float NOT NULL DEFAULT 0,
+    [ExternalHeight] float NOT NULL DEFAULT 0,
+    [ExternalWidth] float NOT NULL DEFAULT 0,
+    [ExternalLength] float NOT NULL DEFAULT 0,
+    [ExternalCubic] float NOT NULL DEFAULT 0,
+    [ExternalCustomerCode] nvarchar(255) NOT NULL DEFAULT '',
+    [ExternalWeight] float NOT NULL DEFAULT 0,
+    [IsReceiveZero] int NOT NULL DEFAULT 0,
+    [LineNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [Notes] nvarchar(max) NOT NULL DEFAULT '',
+    [ProductDesc] nvarchar(255) NOT NULL DEFAULT '',
+    [CustomerLineRef] nvarchar(255) NOT NULL DEFAULT '',
+    [CustomerOrderedProductCode] nvarchar(255) NOT NULL DEFAULT '',
+    [ExternalInvoiceNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [CustomerPONumber] nvarchar(255) NOT NULL DEFAULT '',
+    [CustomerProductCode] nvarchar(255) NOT NULL DEFAULT '',
+    [CustomerLineNo] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [WMS_ConsolChargeDoc] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsolChargeID] bigint NOT NULL DEFAULT 0,
+    [DocumentID] bigint NOT NULL DEFAULT 0,
+    [DocumentType] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_ConsolChargeSummary] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ChargeTypeID] bigint NOT NULL DEFAULT 0,
+    [ProductGroupID] bigint NOT NULL DEFAULT 0,
+    [ChargeQuantity] float NOT NULL DEFAULT 0,
+    [UOMID] bigint NOT NULL DEFAULT 0,
+    [ChargeZoneID] bigint NOT NULL DEFAULT 0,
+    [LineTotal] float NOT NULL DEFAULT 0,
+    [ConsolChargeID] bigint NOT NULL DEFAULT 0,
+    [ChargeDate] datetime NULL,
+    [ChargeRate] float NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_PalletLoad] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [LoadNo] nvarchar(255) NOT NULL DEFAULT '',
+    [CustomerID] bigint NOT NULL DEFAULT 0,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [NumPallets] int NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL
+)
+GO
+
+CREATE TABLE [WMS_PalletLoadLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PalletLoadID] bigint NOT NULL DEFAULT 0,
+    [PackageID] bigint NOT NULL DEFAULT 0,
+    [SalesOrderLineID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_PalletTracking] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ReferenceTypeID] bigint NOT NULL DEFAULT 0,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [PalletTypeID] bigint NOT NULL DEFAULT 0,
+    [QtyIn] float NOT NULL DEFAULT 0,
+    [QtyOut] float NOT NULL DEFAULT 0,
+    [QtyExchange] float NOT NULL DEFAULT 0,
+    [PalletTransferNo] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [WMS_ServiceCharge] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ChargeTotal] float NOT NULL DEFAULT 0,
+    [Tax] float NOT NULL DEFAULT 0,
+    [SubTotal] decimal(18,6) NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NOT NULL DEFAULT '',
+    [ServiceChargeNo] nvarchar(255) NOT NULL DEFAULT '',
+    [CustomerReference] nvarchar(255) NOT NULL DEFAULT '',
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [ChargeDate] datetime NULL,
+    [Generated] int NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [InvoiceID] bigint NOT NULL DEFAULT 0,
+    [PrincipalID] bigint NOT NULL DEFAULT 0,
+    [DebtorID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_ServiceChargeLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Notes] nvarchar(max) NOT NULL DEFAULT '',
+    [ProductGroupID] bigint NOT NULL DEFAULT 0,
+    [LineTotal] float NOT NULL DEFAULT 0,
+    [Tax] float NOT NULL DEFAULT 0,
+    [UOMID] bigint NOT NULL DEFAULT 0,
+    [ChargeQuantity] float NOT NULL DEFAULT 0,
+    [ChargeRate] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargeTypeID] bigint NOT NULL DEFAULT 0,
+    [TaxID] bigint NOT NULL DEFAULT 0,
+    [ServiceChargeID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_StockDistribution] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [DocumentType] int NOT NULL DEFAULT 0,
+    [DocumentID] bigint NOT NULL DEFAULT 0,
+    [DocumentDate] datetime NULL,
+    [DistributedAmount] float NOT NULL DEFAULT 0,
+    [NeedsRedistributionFlag] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_WHArea] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AreaCode] nvarchar(255) NOT NULL DEFAULT '',
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [TemperatureZoneID] bigint NOT NULL DEFAULT 0,
+    [PrincipalID] bigint NOT NULL DEFAULT 0,
+    [DGClassID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [WMS_WHArea_ML] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [WMS_WHAreaID] bigint NOT NULL DEFAULT 0,
+    [LanguageID] bigint NOT NULL DEFAULT 0,
+    [AreaCode] nvarchar(255) NOT NULL DEFAULT '',
+    [Description] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
 -- Warehouse: stock, bins, orders
 CREATE TABLE [WMS_BinLocation] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
@@ -3946,6 +5964,7 @@ CREATE TABLE [WMS_ProdWH] (
     [DateCreated] datetime NULL,
     [DateLastMovement] datetime NULL,
     [DateLastStocktake] datetime NULL,
+    [EstimatedLowStockDate] datetime NULL,
     [LastUpdated] datetime NULL,
     [Active] int NOT NULL DEFAULT 1
 )
@@ -4166,6 +6185,7 @@ CREATE TABLE [CustomerOrderLine] (
     [LineTotal] decimal(18,6) NOT NULL DEFAULT 0,
     [CustomerPONumber] nvarchar(100) NULL,
     [CustomerProductNumber] nvarchar(100) NULL,
+    [TransactionRequestID] bigint NOT NULL DEFAULT 0,
     [Comment] nvarchar(max) NULL
 )
 GO
@@ -4236,6 +6256,9 @@ CREATE TABLE [WMS_Package] (
     [InStocktake] int NOT NULL DEFAULT 0,
     [IsDespatched] int NOT NULL DEFAULT 0,
     [IsReserved] int NOT NULL DEFAULT 0,
+    [IsPrinted] int NOT NULL DEFAULT 0,
+    [DateDespatched] datetime NULL,
+    [DespatchedByID] bigint NOT NULL DEFAULT 0,
     [EnteredByID] bigint NOT NULL DEFAULT 0,
     [DateEntered] datetime NULL
 )
@@ -4273,6 +6296,1906 @@ INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTO
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3], [TextField4]) VALUES ('AUTO_NUMBER', 'STOCK_ADJUSTMENT', 'Stock adjustment', 8, 1, 'WMS_StockAdjustment', 'AdjustmentNo', 'ADJ', '')
 GO
 
+
+-- Product extras: descriptions, allergens, poison schedules, web and "has no" flags, locked products,
+-- supplier and customer product codes, product batches of documents, DG UN numbers, lab tests,
+-- principal defaults and pick method priorities.
+CREATE TABLE [ProductDescription] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NULL DEFAULT 0,
+    [ProductDescriptionTypeID] bigint NULL DEFAULT 0,
+    [FileTypeEnum] int NULL DEFAULT 0,
+    [FileContents] nvarchar(max) NULL,
+    [SEOTitle] nvarchar(255) NULL,
+    [SEODescription] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [ProductAllergen] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NULL DEFAULT 0,
+    [AllergenID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ProductHasNo] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NULL DEFAULT 0,
+    [HasNoID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ProductPoisonSchedule] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PoisonScheduleID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ProductWebsite] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NULL DEFAULT 0,
+    [WebsiteID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [LockedProducts] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NULL DEFAULT 0,
+    [SenderReceiverID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_SupplierProduct] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NULL DEFAULT 0,
+    [SupplierID] bigint NULL DEFAULT 0,
+    [ProductCode] nvarchar(255) NULL,
+    [ProductDescription] nvarchar(255) NULL,
+    [CurrentPrice] decimal(18,6) NULL DEFAULT 0,
+    [CurrentDate] datetime NULL,
+    [CurCurrencyID] bigint NULL DEFAULT 0,
+    [PreviousPrice] decimal(18,6) NULL DEFAULT 0,
+    [PreviousDate] datetime NULL,
+    [PrevCurrencyID] bigint NULL DEFAULT 0,
+    [Ranking] int NULL DEFAULT 0,
+    [MinOrderQty] decimal(18,6) NULL DEFAULT 0,
+    [OrderMultiple] decimal(18,6) NULL DEFAULT 0,
+    [FreightDetails] nvarchar(max) NULL,
+    [Comments] nvarchar(max) NULL,
+    [Active] int NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [UOMID] bigint NULL DEFAULT 0,
+    [LeadTime] bigint NULL DEFAULT 0,
+    [ApprovalStatusID] bigint NULL DEFAULT 0,
+    [ApprovedDate] datetime NULL,
+    [ReviewDate] datetime NULL,
+    [ApprovalNotes] nvarchar(max) NULL,
+    [DelivMo] int NULL DEFAULT 0,
+    [DelivTu] int NULL DEFAULT 0,
+    [DelivWe] int NULL DEFAULT 0,
+    [DelivTh] int NULL DEFAULT 0,
+    [DelivFr] int NULL DEFAULT 0,
+    [DelivSa] int NULL DEFAULT 0,
+    [DelivSu] int NULL DEFAULT 0,
+    [DirectDelivery] int NULL DEFAULT 0,
+    [TariffCode] nvarchar(255) NULL,
+    [ImportDutyPct] decimal(18,6) NULL DEFAULT 0,
+    [PurchaseFreightPct] decimal(18,6) NULL DEFAULT 0,
+    [Barcode] nvarchar(255) NULL,
+    [DirectDeliveryFlag] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_CustomerProduct] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductCode] nvarchar(255) NULL,
+    [ProductDescription] nvarchar(255) NULL,
+    [ProductID] bigint NULL DEFAULT 0,
+    [CustomerID] bigint NULL DEFAULT 0,
+    [Comments] nvarchar(max) NULL,
+    [Active] int NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [MinTrolleyLevel] int NULL DEFAULT 0,
+    [ShowOnWebFlag] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_RecentOrderedProd] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_ProductBatch] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DocumentType] int NULL DEFAULT 0,
+    [DocumentID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [DocumentLineID] bigint NULL DEFAULT 0,
+    [Quantity] decimal(18,6) NULL DEFAULT 0,
+    [GradeID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [AuthorisedUserID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [DG_UNIDInfo] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [UNIDText] nvarchar(max) NULL,
+    [DGClassID] int NULL DEFAULT 0,
+    [DGClassText] nvarchar(max) NULL,
+    [DGProperShippingDescription] nvarchar(255) NULL,
+    [Active] int NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0,
+    [EPGDocumentID] bigint NULL DEFAULT 0,
+    [Threshold] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [QA_ProductLabTest] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NULL DEFAULT 0,
+    [LabTestID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_PrincipalDefault] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [ProductGroupID] bigint NULL DEFAULT 0,
+    [StockOrderChargingUOM] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_PrincipalProdFieldDefault] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [FieldID] bigint NULL DEFAULT 0,
+    [ValueID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PickMethodPriority] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PickMethodID] bigint NULL DEFAULT 0,
+    [PickMethodEnum] int NULL DEFAULT 0,
+    [Ranking] int NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0
+)
+GO
+
+-- Bins and stock: bin restrictions, product bin ranges and pick faces, receipts of stock into bins
+-- (FIFO) and their transactions, revaluations, valuations, storage charge snapshots, targets,
+-- trolleys and minimum sales orders.
+CREATE TABLE [WMS_BinLocationAllergen] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [AllergenID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_BinLocationDGClass] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [DGClassID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_BinLocationPoison] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [PoisonScheduleID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_ProdWHBinRange] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductWarehouseID] bigint NULL DEFAULT 0,
+    [Ranking] int NULL DEFAULT 0,
+    [BinLocationFromID] bigint NULL DEFAULT 0,
+    [BinLocationToID] bigint NULL DEFAULT 0,
+    [MinStockLevel] decimal(18,6) NULL DEFAULT 0,
+    [MaxStockLevel] decimal(18,6) NULL DEFAULT 0,
+    [ReplenishMethodID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_ProdWHPickFace] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductWarehouseID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [MinQuantity] decimal(18,6) NULL DEFAULT 0,
+    [MaxQuantity] decimal(18,6) NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0,
+    [Active] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_ProdWHBatchBinReceipt] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ReferenceTypeID] bigint NULL DEFAULT 0,
+    [ReferenceID] bigint NULL DEFAULT 0,
+    [ReceiptDate] datetime NULL,
+    [SOHQty] decimal(18,6) NULL DEFAULT 0,
+    [ProdWHBatchBinID] bigint NULL DEFAULT 0,
+    [NegativeReceiptFlag] int NULL DEFAULT 0,
+    [ReferenceDetailLineID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_ProdWHBatchBinReceiptTransaction] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProdWHBatchBinReceiptID] bigint NULL DEFAULT 0,
+    [StockTransactionID] bigint NULL DEFAULT 0,
+    [SOHQty] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_ReceiptTransaction] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ReceiptID] bigint NULL DEFAULT 0,
+    [DocumentDate] datetime NULL,
+    [TransactionDate] datetime NULL,
+    [TransactionQty] decimal(18,6) NULL DEFAULT 0,
+    [TransactionType] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_StockRevaluation] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NULL DEFAULT 0,
+    [PrevCostPrice] decimal(18,6) NULL DEFAULT 0,
+    [UpdatedBy] bigint NULL DEFAULT 0,
+    [UpdatedDate] datetime NULL,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [SOHQty] decimal(18,6) NULL DEFAULT 0,
+    [NewCostPrice] decimal(18,6) NULL DEFAULT 0,
+    [PurchaseOrderID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_StockValuation] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Lastupdated] datetime NULL,
+    [UpdatedByID] bigint NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [ValuationDate] datetime NULL,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [StocktakeID] bigint NULL DEFAULT 0,
+    [ExportedFlag] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_StockValuationDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockValuationID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [SOHQty] decimal(18,6) NULL DEFAULT 0,
+    [WIPQty] decimal(18,6) NULL DEFAULT 0,
+    [UnitCost] decimal(18,6) NULL DEFAULT 0,
+    [ListPrice] decimal(18,6) NULL DEFAULT 0,
+    [ReceiptDate] datetime NULL
+)
+GO
+
+CREATE TABLE [WMS_StockValuationBatchBin] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockValuationID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [GradeID] bigint NULL DEFAULT 0,
+    [Serial_Batch] nvarchar(255) NULL,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [SOHQty] decimal(18,6) NULL DEFAULT 0,
+    [ReceiptDate] datetime NULL,
+    [WarehouseID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_StockSnapshotPrincipal] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockSnapshotID] bigint NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [GeneratedDate] datetime NULL,
+    [ReceiverID] bigint NULL DEFAULT 0,
+    [TotalDGPalletsCalc] decimal(18,6) NULL DEFAULT 0,
+    [TotalDGPalletsActual] decimal(18,6) NULL DEFAULT 0,
+    [TotalNonDGPalletsCalc] decimal(18,6) NULL DEFAULT 0,
+    [TotalNonDGPalletsActual] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_StockSnapshotDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NULL DEFAULT 0,
+    [StockSnapshotID] bigint NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [ChargeDate] datetime NULL,
+    [SOHQty] decimal(18,6) NULL DEFAULT 0,
+    [DGFlag] int NULL DEFAULT 0,
+    [ProductGroupID] bigint NULL DEFAULT 0,
+    [Storage_UOMID] bigint NULL DEFAULT 0,
+    [ReceiptDate] datetime NULL,
+    [PalletTypeID] bigint NULL DEFAULT 0,
+    [Volume] decimal(18,6) NULL DEFAULT 0,
+    [Serial_Batch] nvarchar(255) NULL,
+    [UOMID] bigint NULL DEFAULT 0,
+    [ReceiverID] bigint NULL DEFAULT 0,
+    [DespatchSOHQty] decimal(18,6) NULL DEFAULT 0,
+    [CalcPallets] decimal(18,6) NULL DEFAULT 0,
+    [DespatchPallets] decimal(18,6) NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_StockSnapshotDetailPackage] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PackageID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [StockSnapshotID] bigint NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [ChargeDate] datetime NULL
+)
+GO
+
+CREATE TABLE [WMS_StockSnapshotSummary] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockSnapshotID] bigint NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [ChargePallets] decimal(18,6) NULL DEFAULT 0,
+    [ProductGroupID] bigint NULL DEFAULT 0,
+    [PalletTypeID] bigint NULL DEFAULT 0,
+    [ChargeDate] datetime NULL,
+    [SOHQuantity] decimal(18,6) NULL DEFAULT 0,
+    [TotalCubic] decimal(18,6) NULL DEFAULT 0,
+    [DGStorageFlag] int NULL DEFAULT 0,
+    [UOMID] bigint NULL DEFAULT 0,
+    [ReceiverID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [Pallets] decimal(18,6) NULL DEFAULT 0,
+    [DespPallets] decimal(18,6) NULL DEFAULT 0,
+    [DespChargePallets] decimal(18,6) NULL DEFAULT 0,
+    [BinClassID] bigint NULL DEFAULT 0,
+    [BinCount] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_StockSnapshotExtraCharge] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockSnapshotID] bigint NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [SOHQuantity] decimal(18,6) NULL DEFAULT 0,
+    [ChargeDate] datetime NULL,
+    [UOMID] bigint NULL DEFAULT 0,
+    [TotalCubic] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_StocksnapshotPalletRental] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockSnapshotID] bigint NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [PalletTypeID] bigint NULL DEFAULT 0,
+    [SOHQuantity] decimal(18,6) NULL DEFAULT 0,
+    [ChargeDate] datetime NULL
+)
+GO
+
+CREATE TABLE [WMS_StockSnapshotTransaction] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockSnapshotID] bigint NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [Serial_Batch] nvarchar(255) NULL,
+    [GradeID] bigint NULL DEFAULT 0,
+    [Qty] decimal(18,6) NULL DEFAULT 0,
+    [TransactionDate] datetime NULL,
+    [TransactionType] int NULL DEFAULT 0,
+    [ReferenceID] bigint NULL DEFAULT 0,
+    [UserID] bigint NULL DEFAULT 0,
+    [ReasonID] bigint NULL DEFAULT 0,
+    [UOMID] bigint NULL DEFAULT 0,
+    [TransactionQty] decimal(18,6) NULL DEFAULT 0,
+    [DocumentDate] datetime NULL,
+    [UseByDate] datetime NULL,
+    [MFGDate] datetime NULL,
+    [Reference] nvarchar(255) NULL,
+    [PackageID] bigint NULL DEFAULT 0,
+    [ReferenceDetailLineID] bigint NULL DEFAULT 0,
+    [NonTraceSerialBatch] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [WMS_WarehouseTargets] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [TargetMonth] int NULL DEFAULT 0,
+    [AvgPerSale] decimal(18,6) NULL DEFAULT 0,
+    [ItemsPerTxn] decimal(18,6) NULL DEFAULT 0,
+    [StoreTarget] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_Trolley] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AddressID] bigint NULL DEFAULT 0,
+    [RequiresCreditNote] int NULL DEFAULT 0,
+    [SerialNo] nvarchar(255) NULL,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [DebtorID] bigint NULL DEFAULT 0,
+    [ReceiverID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [Capacity] decimal(18,6) NULL DEFAULT 0,
+    [CurrentLevel] decimal(18,6) NULL DEFAULT 0,
+    [Active] int NULL DEFAULT 0,
+    [SalesOrderID] bigint NULL DEFAULT 0,
+    [LastChecked] datetime NULL,
+    [RequiresLastRead] int NULL DEFAULT 0,
+    [ReturnConsignmentID] bigint NULL DEFAULT 0,
+    [TrolleyProductID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_MinSalesOrder] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CustomerGroupID] bigint NULL DEFAULT 0,
+    [CustomerID] bigint NULL DEFAULT 0,
+    [ProductGroupID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [Quantity] decimal(18,6) NULL DEFAULT 0,
+    [Multiple] decimal(18,6) NULL DEFAULT 0,
+    [Value] decimal(18,6) NULL DEFAULT 0,
+    [Weight] decimal(18,6) NULL DEFAULT 0,
+    [EffectiveFrom] datetime NULL,
+    [EffectiveTo] datetime NULL,
+    [Active] int NULL DEFAULT 0
+)
+GO
+
+-- Packages: package numbers, their lines, and the packages of each kind of order.
+CREATE TABLE [WMS_PackageNumber] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PackageNumber] nvarchar(255) NULL,
+    [BarCode] nvarchar(255) NULL,
+    [PackageTypeID] bigint NULL DEFAULT 0,
+    [StatusID] bigint NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [PrefixID] bigint NULL DEFAULT 0,
+    [ReservedUserID] bigint NULL DEFAULT 0,
+    [CreatedBy] bigint NULL DEFAULT 0,
+    [CreatedDate] datetime NULL
+)
+GO
+
+CREATE TABLE [WMS_PackageLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [Quantity] decimal(18,6) NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [GradeID] bigint NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [OrigQuantity] decimal(18,6) NULL DEFAULT 0,
+    [ChildPackageID] bigint NULL DEFAULT 0,
+    [StockNotesID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [CustomerOrderPackage] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CustomerOrderID] bigint NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [CreatedAfterDespatch] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StockOrderPackage] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockOrderID] bigint NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PurchaseOrderPackage] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PurchaseOrderID] bigint NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SalesOrderPackage] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SalesOrderID] bigint NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [CreatedAfterDespatch] int NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [Quantity] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StockMovementPackage] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockMovementID] bigint NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [FromBinLocationID] bigint NULL DEFAULT 0,
+    [ToBinLocationID] bigint NULL DEFAULT 0,
+    [ToBinCode] nvarchar(255) NULL,
+    [ToBinDesc] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [OrderShipmentDetailLabel] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [OrderShipmentDetailID] bigint NULL DEFAULT 0,
+    [ItemNo] int NULL DEFAULT 0,
+    [Barcode] nvarchar(255) NULL,
+    [BarcodeFormatEnum] int NULL DEFAULT 0
+)
+GO
+
+-- Customer orders: bulk pick slips, the change log, import exceptions and the PDA's repick queue.
+CREATE TABLE [CustomerOrderBulkSlip] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AssignedToID] bigint NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [DateRequired] datetime NULL,
+    [LabelsVerifiedFlag] int NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0,
+    [ManifestCounter] int NULL DEFAULT 0,
+    [ManifestID] bigint NULL DEFAULT 0,
+    [ManualLabelVerifyFlag] int NULL DEFAULT 0,
+    [OrderDate] datetime NULL,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [PrintAscendingFlag] int NULL DEFAULT 0,
+    [PrintNeededFlag] int NULL DEFAULT 0,
+    [ReceiverID] bigint NULL DEFAULT 0,
+    [ShortLabelVerifyFlag] int NULL DEFAULT 0,
+    [ShortPickFlag] int NULL DEFAULT 0,
+    [SlipNumber] nvarchar(255) NULL,
+    [StatusID] bigint NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [LabelsVerifiedByUserID] bigint NULL DEFAULT 0,
+    [LabelsVerifiedDateTime] datetime NULL
+)
+GO
+
+CREATE TABLE [CustomerOrderChangeLog] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ChangedFieldID] bigint NULL DEFAULT 0,
+    [CustomerOrderID] bigint NULL DEFAULT 0,
+    [DateSent] datetime NULL,
+    [DateUpdated] datetime NULL,
+    [ReasonID] bigint NULL DEFAULT 0,
+    [UserID] bigint NULL DEFAULT 0,
+    [ValueAfter] nvarchar(255) NULL,
+    [ValueBefore] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [CustomerOrderImportExceptions] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CustomerOrderID] bigint NULL DEFAULT 0,
+    [CustomerOrderImportExceptionTypeID] bigint NULL DEFAULT 0,
+    [ErrorMessage] nvarchar(max) NULL,
+    [FileName] nvarchar(255) NULL,
+    [IsExceptionCleared] int NULL DEFAULT 0,
+    [LogWhen] datetime NULL,
+    [RawDataLine] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [PDA_RepickQueue] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CustomerOrderID] bigint NULL DEFAULT 0,
+    [WhenLogged] datetime NULL
+)
+GO
+
+-- Stock orders (receipts): batch lines, answers to receipt questions, photos, import exceptions,
+-- pre-planning. StockOrderBatch, which the pick slip joins, is the stock orders' batch lines.
+CREATE TABLE [StockOrderBatchDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockOrderID] bigint NULL DEFAULT 0,
+    [StockOrderLineID] bigint NULL DEFAULT 0,
+    [QtyOrdered] decimal(18,6) NULL DEFAULT 0,
+    [SOHQtyOrdered] decimal(18,6) NULL DEFAULT 0,
+    [QtyReceived] decimal(18,6) NULL DEFAULT 0,
+    [SOHQtyReceived] decimal(18,6) NULL DEFAULT 0,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [SerialBatch] nvarchar(255) NULL,
+    [Notes] nvarchar(max) NULL,
+    [GradeID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [QtyBackOrder] decimal(18,6) NULL DEFAULT 0,
+    [QtyConfirmed] decimal(18,6) NULL DEFAULT 0,
+    [SOHQtyConfirmed] decimal(18,6) NULL DEFAULT 0,
+    [UnitCost] decimal(18,6) NULL DEFAULT 0,
+    [ScannedFlag] int NULL DEFAULT 0,
+    [PDAQtyReceived] decimal(18,6) NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [IncludeSlipSheet] int NULL DEFAULT 0,
+    [StockNotesID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE VIEW [StockOrderBatch] AS SELECT * FROM [StockOrderBatchDetail]
+GO
+
+CREATE TABLE [StockOrderAnswer] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockOrderID] bigint NULL DEFAULT 0,
+    [StockOrderLineID] bigint NULL DEFAULT 0,
+    [StockOrderBatchDetailID] bigint NULL DEFAULT 0,
+    [QuestionID] bigint NULL DEFAULT 0,
+    [DisplayOrder] int NULL DEFAULT 0,
+    [AnswerTime] datetime NULL,
+    [AnswerType] int NULL DEFAULT 0,
+    [TextAnswer] nvarchar(255) NULL,
+    [NumericAnswer] decimal(18,6) NULL DEFAULT 0,
+    [EnteredByID] bigint NULL DEFAULT 0,
+    [EnteredByDate] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [IncorrectAnswer] bit NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StockOrderPhoto] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PDAUID] nvarchar(255) NULL,
+    [StockOrderID] bigint NULL DEFAULT 0,
+    [StockOrderLineID] bigint NULL DEFAULT 0,
+    [FileName] nvarchar(255) NULL,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0,
+    [StockOrderAnswerID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StockOrderImportExceptions] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockOrderID] bigint NULL DEFAULT 0,
+    [IsExceptionCleared] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StockOrderPrePlanning] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockOrderLineID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [Qty] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+-- Purchase orders: batch lines, answers, cost details and their templates, instructions, lab tests,
+-- and the creditor invoices matched to them.
+CREATE TABLE [PurchaseOrderBatchDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PurchaseOrderID] bigint NULL DEFAULT 0,
+    [PurchaseOrderLineID] bigint NULL DEFAULT 0,
+    [QtyOrdered] decimal(18,6) NULL DEFAULT 0,
+    [SOHQtyOrdered] decimal(18,6) NULL DEFAULT 0,
+    [QtyReceived] decimal(18,6) NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [GradeID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [QtyBackOrder] decimal(18,6) NULL DEFAULT 0,
+    [QtyConfirmed] decimal(18,6) NULL DEFAULT 0,
+    [SOHQtyConfirmed] decimal(18,6) NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [UnitCost] decimal(18,6) NULL DEFAULT 0,
+    [PDAQtyReceived] decimal(18,6) NULL DEFAULT 0,
+    [SOHQtyReceived] decimal(18,6) NULL DEFAULT 0,
+    [StockOrderLineID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [StockNotesID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PurchaseOrderAnswer] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PurchaseOrderID] bigint NULL DEFAULT 0,
+    [PurchaseOrderBatchDetailID] bigint NULL DEFAULT 0,
+    [QuestionID] bigint NULL DEFAULT 0,
+    [NumericAnswer] decimal(18,6) NULL DEFAULT 0,
+    [TextAnswer] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [PurchaseOrderCostDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PurchaseOrderID] bigint NULL DEFAULT 0,
+    [PurchaseOrderLineID] bigint NULL DEFAULT 0,
+    [PurchaseCostID] bigint NULL DEFAULT 0,
+    [PurchaseCostMethodID] bigint NULL DEFAULT 0,
+    [CostMethodENum] int NULL DEFAULT 0,
+    [CostLevel] int NULL DEFAULT 0,
+    [CostBasis] decimal(18,6) NULL DEFAULT 0,
+    [Rate1] decimal(18,6) NULL DEFAULT 0,
+    [Rate1IsPercent] int NULL DEFAULT 0,
+    [Rate2Multiply] decimal(18,6) NULL DEFAULT 0,
+    [Rate3Divide] decimal(18,6) NULL DEFAULT 0,
+    [CostResult] decimal(18,6) NULL DEFAULT 0,
+    [Active] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PurchaseOrderCostDetailTemplate] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NULL DEFAULT 0,
+    [SupplierID] bigint NULL DEFAULT 0,
+    [IncotermID] bigint NULL DEFAULT 0,
+    [PurchaseCostID] bigint NULL DEFAULT 0,
+    [Rate1] decimal(18,6) NULL DEFAULT 0,
+    [Rate1IsPercent] int NULL DEFAULT 0,
+    [Rate2Multiply] decimal(18,6) NULL DEFAULT 0,
+    [Rate3Divide] decimal(18,6) NULL DEFAULT 0,
+    [Active] int NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [UpdatedByID] bigint NULL DEFAULT 0,
+    [OrderTypeID] bigint NULL DEFAULT 0,
+    [PackageTypeID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PurchaseOrderInstruction] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [Active] int NULL DEFAULT 0,
+    [Sorting] int NULL DEFAULT 0,
+    [IsDefault] int NULL DEFAULT 0,
+    [Instruction] nvarchar(255) NULL,
+    [CreatedBy] bigint NULL DEFAULT 0,
+    [CreateDate] datetime NULL,
+    [UpdatedBy] bigint NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [IsAutoPrint] int NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [PrintPosition] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PurchaseOrderLabTest] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PurchaseOrderLineID] bigint NULL DEFAULT 0,
+    [TestID] bigint NULL DEFAULT 0,
+    [QtyOrdered] decimal(18,6) NULL DEFAULT 0,
+    [UnitCost] decimal(18,6) NULL DEFAULT 0,
+    [ExtCost] decimal(18,6) NULL DEFAULT 0,
+    [TaxAmount] decimal(18,6) NULL DEFAULT 0,
+    [TaxID] bigint NULL DEFAULT 0,
+    [PurchaseCategoryID] bigint NULL DEFAULT 0,
+    [LineTotal] decimal(18,6) NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [ManualPrice] int NULL DEFAULT 0,
+    [QtyReceived] decimal(18,6) NULL DEFAULT 0,
+    [QtyBackOrder] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_CreditorInvoicePurchaseOrder] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Amount] decimal(18,6) NULL DEFAULT 0,
+    [CreditorInvoiceID] bigint NULL DEFAULT 0,
+    [PurchaseOrderID] bigint NULL DEFAULT 0
+)
+GO
+
+-- Sales orders: quotes and templates (their lines share the order lines' SQL), batch lines, bulk
+-- slip delivery runs, extra charges, import exceptions, line audit, template schedules, point of
+-- sale, cash receipts of sales, employees.
+CREATE TABLE [SalesOrder_Quote] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [FinancialStatusID] bigint NULL DEFAULT 0,
+    [SalesOrderID] bigint NULL DEFAULT 0,
+    [OrderNo] nvarchar(255) NULL,
+    [BackOrderNo] nvarchar(255) NULL,
+    [OrderDate] datetime NULL,
+    [CustomerID] bigint NULL DEFAULT 0,
+    [ProspectID] bigint NULL DEFAULT 0,
+    [EmployeeID] bigint NULL DEFAULT 0,
+    [CustomerReference] nvarchar(255) NULL,
+    [Reference] nvarchar(255) NULL,
+    [CustomerPickupFlag] int NULL DEFAULT 0,
+    [DestinationID] bigint NULL DEFAULT 0,
+    [DestinationManAddress] int NULL DEFAULT 0,
+    [DestinationName] nvarchar(255) NULL,
+    [DestinationAddressID] bigint NULL DEFAULT 0,
+    [DestinationContactName] nvarchar(255) NULL,
+    [DestinationTelephoneNo] nvarchar(255) NULL,
+    [DestinationAreaID] bigint NULL DEFAULT 0,
+    [DeliveryFlag] int NULL DEFAULT 0,
+    [DeliveryDate] datetime NULL,
+    [DeliveryTimeFrom] datetime NULL,
+    [DeliveryTimeTo] datetime NULL,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [DispatchBinID] bigint NULL DEFAULT 0,
+    [OperationalStatusID] bigint NULL DEFAULT 0,
+    [Instructions] nvarchar(max) NULL,
+    [OrderPrinted] int NULL DEFAULT 0,
+    [DespatchDockedPrinted] int NULL DEFAULT 0,
+    [AllowPartialBackorders] int NULL DEFAULT 0,
+    [Operator] nvarchar(255) NULL,
+    [SubTotal] decimal(18,6) NULL DEFAULT 0,
+    [LocalSubTotal] decimal(18,6) NULL DEFAULT 0,
+    [TotalExtraCharges] decimal(18,6) NULL DEFAULT 0,
+    [LocalTotalExtraCharges] decimal(18,6) NULL DEFAULT 0,
+    [Tax] decimal(18,6) NULL DEFAULT 0,
+    [LocalTax] decimal(18,6) NULL DEFAULT 0,
+    [TotalAmount] decimal(18,6) NULL DEFAULT 0,
+    [LocalTotalAmount] decimal(18,6) NULL DEFAULT 0,
+    [ExciseDutyAmount] decimal(18,6) NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0,
+    [ChargeZoneID] bigint NULL DEFAULT 0,
+    [DeliveryRunID] bigint NULL DEFAULT 0,
+    [ConsignmentReference] nvarchar(255) NULL,
+    [DateEntered] datetime NULL,
+    [EnteredByID] bigint NULL DEFAULT 0,
+    [SalesmanID] bigint NULL DEFAULT 0,
+    [SalesAreaID] bigint NULL DEFAULT 0,
+    [TaxExemptFlag] int NULL DEFAULT 0,
+    [TaxExempt] nvarchar(255) NULL,
+    [CarrierID] bigint NULL DEFAULT 0,
+    [IsDirectInvoice] int NULL DEFAULT 0,
+    [IsCreditNote] int NULL DEFAULT 0,
+    [CreditStock] int NULL DEFAULT 0,
+    [CreditInvoiceID] bigint NULL DEFAULT 0,
+    [CreditReasonID] bigint NULL DEFAULT 0,
+    [DespatchDate] datetime NULL,
+    [InvoiceDate] datetime NULL,
+    [TaxTypeID] bigint NULL DEFAULT 0,
+    [DeliveryRequired] int NULL DEFAULT 0,
+    [NumField1] bigint NULL DEFAULT 0,
+    [NumField2] bigint NULL DEFAULT 0,
+    [TextField1] nvarchar(255) NULL,
+    [TextField2] nvarchar(255) NULL,
+    [TextField3] nvarchar(255) NULL,
+    [FlagField1] int NULL DEFAULT 0,
+    [FlagField2] int NULL DEFAULT 0,
+    [SubcontractorID] bigint NULL DEFAULT 0,
+    [TransportModeID] bigint NULL DEFAULT 0,
+    [InvoiceID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SalesOrderLine_Quote] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SalesOrderID] bigint NULL DEFAULT 0,
+    [LineNumber] nvarchar(255) NULL,
+    [LineTypeID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [ProductUOMID] bigint NULL DEFAULT 0,
+    [QtyOrdered] decimal(18,6) NULL DEFAULT 0,
+    [SOHQtyOrdered] decimal(18,6) NULL DEFAULT 0,
+    [QtyShipped] decimal(18,6) NULL DEFAULT 0,
+    [SOHQtyShipped] decimal(18,6) NULL DEFAULT 0,
+    [BackOrderQty] decimal(18,6) NULL DEFAULT 0,
+    [LineCompleted] int NULL DEFAULT 0,
+    [UnitCost] decimal(18,6) NULL DEFAULT 0,
+    [TaxID] bigint NULL DEFAULT 0,
+    [ExciseID] bigint NULL DEFAULT 0,
+    [ExciseUnit] decimal(18,6) NULL DEFAULT 0,
+    [ExciseRate] decimal(18,6) NULL DEFAULT 0,
+    [TaxRate] decimal(18,6) NULL DEFAULT 0,
+    [Tax] decimal(18,6) NULL DEFAULT 0,
+    [LineTotal] decimal(18,6) NULL DEFAULT 0,
+    [LineExtension] decimal(18,6) NULL DEFAULT 0,
+    [LocalLineExtension] decimal(18,6) NULL DEFAULT 0,
+    [Comment] nvarchar(max) NULL,
+    [Tint] nvarchar(255) NULL,
+    [InvoiceLineID] bigint NULL DEFAULT 0,
+    [ConsolidPickingSlipID] bigint NULL DEFAULT 0,
+    [SOHQuantity] decimal(18,6) NULL DEFAULT 0,
+    [DiscPercentage] decimal(18,6) NULL DEFAULT 0,
+    [DiscountAmount] decimal(18,6) NULL DEFAULT 0,
+    [UnitPrice] decimal(18,6) NULL DEFAULT 0,
+    [LocalUnitPrice] decimal(18,6) NULL DEFAULT 0,
+    [DespatchDate] datetime NULL,
+    [ManualPrice] int NULL DEFAULT 0,
+    [CataloguePrice] int NULL DEFAULT 0,
+    [UnitPriceInclTax] decimal(18,6) NULL DEFAULT 0,
+    [ProductDesc] nvarchar(255) NULL,
+    [PromotionPriceID] bigint NULL DEFAULT 0,
+    [KiloPriced] int NULL DEFAULT 0,
+    [TotalWeightEntered] int NULL DEFAULT 0,
+    [PricingEffectiveID] bigint NULL DEFAULT 0,
+    [OnCostFreight] decimal(18,6) NULL DEFAULT 0,
+    [TotalWeight] decimal(18,6) NULL DEFAULT 0,
+    [TotalVolume] decimal(18,6) NULL DEFAULT 0,
+    [ManualCost] int NULL DEFAULT 0,
+    [UnitPriceDiscPerc] decimal(18,6) NULL DEFAULT 0,
+    [SystemPrice] decimal(18,6) NULL DEFAULT 0,
+    [PromoDiscValue] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SalesOrder_Template] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [OrderNo] nvarchar(255) NULL,
+    [CustomerID] bigint NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [IsCreditNote] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SalesOrderLine_Template] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SalesOrderID] bigint NULL DEFAULT 0,
+    [LineNumber] nvarchar(255) NULL,
+    [LineTypeID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [ProductUOMID] bigint NULL DEFAULT 0,
+    [QtyOrdered] decimal(18,6) NULL DEFAULT 0,
+    [SOHQtyOrdered] decimal(18,6) NULL DEFAULT 0,
+    [QtyShipped] decimal(18,6) NULL DEFAULT 0,
+    [SOHQtyShipped] decimal(18,6) NULL DEFAULT 0,
+    [BackOrderQty] decimal(18,6) NULL DEFAULT 0,
+    [LineCompleted] int NULL DEFAULT 0,
+    [UnitCost] decimal(18,6) NULL DEFAULT 0,
+    [TaxID] bigint NULL DEFAULT 0,
+    [ExciseID] bigint NULL DEFAULT 0,
+    [ExciseUnit] decimal(18,6) NULL DEFAULT 0,
+    [ExciseRate] decimal(18,6) NULL DEFAULT 0,
+    [TaxRate] decimal(18,6) NULL DEFAULT 0,
+    [Tax] decimal(18,6) NULL DEFAULT 0,
+    [LineTotal] decimal(18,6) NULL DEFAULT 0,
+    [LineExtension] decimal(18,6) NULL DEFAULT 0,
+    [LocalLineExtension] decimal(18,6) NULL DEFAULT 0,
+    [Comment] nvarchar(max) NULL,
+    [Tint] nvarchar(255) NULL,
+    [InvoiceLineID] bigint NULL DEFAULT 0,
+    [ConsolidPickingSlipID] bigint NULL DEFAULT 0,
+    [SOHQuantity] decimal(18,6) NULL DEFAULT 0,
+    [DiscPercentage] decimal(18,6) NULL DEFAULT 0,
+    [DiscountAmount] decimal(18,6) NULL DEFAULT 0,
+    [UnitPrice] decimal(18,6) NULL DEFAULT 0,
+    [LocalUnitPrice] decimal(18,6) NULL DEFAULT 0,
+    [DespatchDate] datetime NULL,
+    [ManualPrice] int NULL DEFAULT 0,
+    [CataloguePrice] int NULL DEFAULT 0,
+    [UnitPriceInclTax] decimal(18,6) NULL DEFAULT 0,
+    [ProductDesc] nvarchar(255) NULL,
+    [PromotionPriceID] bigint NULL DEFAULT 0,
+    [KiloPriced] int NULL DEFAULT 0,
+    [TotalWeightEntered] int NULL DEFAULT 0,
+    [PricingEffectiveID] bigint NULL DEFAULT 0,
+    [OnCostFreight] decimal(18,6) NULL DEFAULT 0,
+    [TotalWeight] decimal(18,6) NULL DEFAULT 0,
+    [TotalVolume] decimal(18,6) NULL DEFAULT 0,
+    [ManualCost] int NULL DEFAULT 0,
+    [UnitPriceDiscPerc] decimal(18,6) NULL DEFAULT 0,
+    [SystemPrice] decimal(18,6) NULL DEFAULT 0,
+    [PromoDiscValue] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SalesOrderTemplateSchedule] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SalesOrderTemplateID] bigint NULL DEFAULT 0,
+    [StartDate] datetime NULL,
+    [FrequencyWeeks] int NULL DEFAULT 0,
+    [Active] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SalesOrderTemplateScheduleDays] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SalesOrderTemplateScheduleID] bigint NULL DEFAULT 0,
+    [DayOfWeekEnum] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SalesOrderBatchDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SalesOrderID] bigint NULL DEFAULT 0,
+    [SalesOrderLineID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [SerialBatchID] bigint NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [QtyOrdered] decimal(18,6) NULL DEFAULT 0,
+    [QtyShipped] decimal(18,6) NULL DEFAULT 0,
+    [UseByDate] datetime NULL,
+    [GradeID] bigint NULL DEFAULT 0,
+    [MfgDate] datetime NULL,
+    [ProdWHBatchBinID] bigint NULL DEFAULT 0,
+    [SOHQtyOrdered] decimal(18,6) NULL DEFAULT 0,
+    [SOHQtyShipped] decimal(18,6) NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [QtyPicked] decimal(18,6) NULL DEFAULT 0,
+    [PickedFlag] int NULL DEFAULT 0,
+    [ScannedFlag] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SalesOrderBulkSlipDelivRun] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SalesOrderBulkSlipID] bigint NULL DEFAULT 0,
+    [DeliveryRunID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SalesOrderExtraCharge] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Tax] decimal(18,6) NULL DEFAULT 0,
+    [ChargeTotal] decimal(18,6) NULL DEFAULT 0,
+    [DiscAmount] decimal(18,6) NULL DEFAULT 0,
+    [ChargeID] bigint NULL DEFAULT 0,
+    [ChargeTaxID] bigint NULL DEFAULT 0,
+    [SalesOrderID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SalesOrderExtraCharge_Quote] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Tax] decimal(18,6) NULL DEFAULT 0,
+    [ChargeTotal] decimal(18,6) NULL DEFAULT 0,
+    [DiscAmount] decimal(18,6) NULL DEFAULT 0,
+    [ChargeID] bigint NULL DEFAULT 0,
+    [ChargeTaxID] bigint NULL DEFAULT 0,
+    [SalesOrderID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SalesOrderImportExceptions] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SalesOrderID] bigint NULL DEFAULT 0,
+    [RawDataLine] nvarchar(max) NULL,
+    [ErrorMessage] nvarchar(max) NULL,
+    [FileName] nvarchar(255) NULL,
+    [SalesOrderImportExceptionTypeID] bigint NULL DEFAULT 0,
+    [LogWhen] datetime NULL,
+    [IsExceptionCleared] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SalesOrderLineAudit] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [OrderLineID] bigint NULL DEFAULT 0,
+    [DateChange] datetime NULL,
+    [PreviousPrice] decimal(18,6) NULL DEFAULT 0,
+    [NewPrice] decimal(18,6) NULL DEFAULT 0,
+    [PreviousOrdered] decimal(18,6) NULL DEFAULT 0,
+    [OrderedQty] decimal(18,6) NULL DEFAULT 0,
+    [PrevUOMID] bigint NULL DEFAULT 0,
+    [UOMID] bigint NULL DEFAULT 0,
+    [PrevDiscountPrec] decimal(18,6) NULL DEFAULT 0,
+    [DiscountPerc] decimal(18,6) NULL DEFAULT 0,
+    [UserID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [POSDataBinding] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ReferencePropertyName] nvarchar(255) NULL,
+    [BindingDataSource] nvarchar(255) NULL,
+    [BindingMember] nvarchar(255) NULL,
+    [LastUpdated] datetime NULL,
+    [State] int NULL DEFAULT 0,
+    [FullDescription] nvarchar(255) NULL,
+    [ReferenceTypeID] int NULL DEFAULT 0,
+    [ReferenceID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [POSParkedSalesOrder] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [EmployeeID] int NULL DEFAULT 0,
+    [SalesOrderID] int NULL DEFAULT 0,
+    [ParkedDateTime] datetime NULL,
+    [MachineName] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [POSProduct] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ReferenceTypeID] int NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [Name] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [SQLFilter] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [POSProductGroup] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [POSProductID] bigint NULL DEFAULT 0,
+    [POSGroupID] bigint NULL DEFAULT 0,
+    [Name] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [FMS_CashReceiptsHeader] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AfterpayOrderNo] nvarchar(255) NULL,
+    [AutoCalculateFlag] int NULL DEFAULT 0,
+    [BankAccountID] bigint NULL DEFAULT 0,
+    [BatchReferenceNo] nvarchar(255) NULL,
+    [ChangeGiven] decimal(18,6) NULL DEFAULT 0,
+    [CreatedDate] datetime NULL,
+    [CreditCardExpiryDate] datetime NULL,
+    [CreditCardNameOnCard] nvarchar(255) NULL,
+    [CreditCardNo] nvarchar(255) NULL,
+    [CreditCardTypeID] bigint NULL DEFAULT 0,
+    [CurrencyID] bigint NULL DEFAULT 0,
+    [CustomerID] bigint NULL DEFAULT 0,
+    [DDChequeBank] nvarchar(255) NULL,
+    [DDChequeBSB_Branch] nvarchar(255) NULL,
+    [DDChequeReferenceNo] nvarchar(255) NULL,
+    [DDPayeeName] nvarchar(255) NULL,
+    [ExchangeRate] decimal(18,6) NULL DEFAULT 0,
+    [FolioNo] nvarchar(255) NULL,
+    [GLPeriodID] bigint NULL DEFAULT 0,
+    [IsDistributed] int NULL DEFAULT 0,
+    [IsPercentageDiscount] int NULL DEFAULT 0,
+    [ParentFlag] int NULL DEFAULT 0,
+    [PaymentMethodID] bigint NULL DEFAULT 0,
+    [PaymentReference] nvarchar(255) NULL,
+    [ProFormaInvoiceID] bigint NULL DEFAULT 0,
+    [ReceiptDate] datetime NULL,
+    [ReceiptNo] nvarchar(255) NULL,
+    [ReconciliatedFlag] int NULL DEFAULT 0,
+    [SettlementDiscount] decimal(18,6) NULL DEFAULT 0,
+    [StatusID] bigint NULL DEFAULT 0,
+    [TotalAmount] decimal(18,6) NULL DEFAULT 0,
+    [UnAllocatedAdjustment] decimal(18,6) NULL DEFAULT 0,
+    [UnAllocatedCash] decimal(18,6) NULL DEFAULT 0,
+    [UnAllocatedDiscount] decimal(18,6) NULL DEFAULT 0,
+    [VoucherID] bigint NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [BankDepositID] bigint NULL DEFAULT 0,
+    [GUID] nvarchar(50) NULL
+)
+GO
+
+CREATE TABLE [Employee] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [EmployeeNo] nvarchar(255) NULL,
+    [Name] nvarchar(255) NULL,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0,
+    [Active] int NULL DEFAULT 0,
+    [IsCounterStaff] int NULL DEFAULT 0,
+    [CardNumber] nvarchar(255) NULL,
+    [SalesmanID] bigint NULL DEFAULT 0,
+    [EmployeeTypeID] bigint NULL DEFAULT 0,
+    [AddressID] bigint NULL DEFAULT 0,
+    [PricingDebtorID] bigint NULL DEFAULT 0,
+    [MaxDiscount] decimal(18,6) NULL DEFAULT 0,
+    [DefaultWarehouseID] bigint NULL DEFAULT 0,
+    [DefaultDepotID] bigint NULL DEFAULT 0
+)
+GO
+
+-- Stock movements, regrades, re-orders, stocktakes and record transfers.
+CREATE TABLE [StockMovement] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockMovementNo] nvarchar(255) NULL,
+    [StockMovementDate] datetime NULL,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [FromWarehouseID] bigint NULL DEFAULT 0,
+    [ToWarehouseID] bigint NULL DEFAULT 0,
+    [CreatedDateTime] datetime NULL,
+    [UserID] bigint NULL DEFAULT 0,
+    [StatusID] bigint NULL DEFAULT 0,
+    [Reference] nvarchar(255) NULL,
+    [Notes] nvarchar(max) NULL,
+    [LastUpdated] datetime NULL,
+    [FromWhsAreaID] bigint NULL DEFAULT 0,
+    [FromWorkCentreID] bigint NULL DEFAULT 0,
+    [ToWhsAreaID] bigint NULL DEFAULT 0,
+    [ToWorkCentreID] bigint NULL DEFAULT 0,
+    [AssignedToID] bigint NULL DEFAULT 0,
+    [ReplenishMethodID] bigint NULL DEFAULT 0,
+    [ProdReportGroupID] bigint NULL DEFAULT 0,
+    [StockMovementType] int NULL DEFAULT 0,
+    [KitProductID] bigint NULL DEFAULT 0,
+    [KitBinLocationID] bigint NULL DEFAULT 0,
+    [KitQuantity] decimal(18,6) NULL DEFAULT 0,
+    [ConvertProduct] int NULL DEFAULT 0,
+    [MfgDate] datetime NULL,
+    [SellPrice] decimal(18,6) NULL DEFAULT 0,
+    [ActualMovementDate] datetime NULL,
+    [PriorityOption] int NULL DEFAULT 0,
+    [IsReplenishmentFlag] int NULL DEFAULT 0,
+    [AllowMoveFromPackagesFlag] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StockMovementLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NULL DEFAULT 0,
+    [UOMID] bigint NULL DEFAULT 0,
+    [TransferQty] decimal(18,6) NULL DEFAULT 0,
+    [SOHQuantity] decimal(18,6) NULL DEFAULT 0,
+    [StockMovementID] bigint NULL DEFAULT 0,
+    [ToProductID] bigint NULL DEFAULT 0,
+    [ProductCost] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StockMovementBatchDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockMovementLineID] bigint NULL DEFAULT 0,
+    [StockMovementID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [GradeID] bigint NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [MfgDate] datetime NULL,
+    [UseByDate] datetime NULL,
+    [TransferQty] decimal(18,6) NULL DEFAULT 0,
+    [SOHQuantity] decimal(18,6) NULL DEFAULT 0,
+    [FromProdWHBatchBinID] bigint NULL DEFAULT 0,
+    [ToBinLocationID] bigint NULL DEFAULT 0,
+    [NewGradeID] bigint NULL DEFAULT 0,
+    [RegradeReasonID] bigint NULL DEFAULT 0,
+    [ManualReason] nvarchar(255) NULL,
+    [ToProductID] bigint NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [FromSOHQtyPicked] decimal(18,6) NULL DEFAULT 0,
+    [ToSOHQtyPutAway] decimal(18,6) NULL DEFAULT 0,
+    [SOHQtyReserved] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StockRegradeLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [RegradeID] bigint NULL DEFAULT 0,
+    [LineNumber] int NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [MfgDate] datetime NULL,
+    [UseByDate] datetime NULL,
+    [Serial_Batch] nvarchar(255) NULL,
+    [OldGradeID] bigint NULL DEFAULT 0,
+    [SOHQty] decimal(18,6) NULL DEFAULT 0,
+    [NewGradeID] bigint NULL DEFAULT 0,
+    [SOHRegradeQty] decimal(18,6) NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [StockNotesID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StockReOrderWarehouse] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockReOrderID] bigint NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StockReOrderLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockReOrderID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [ProductUOMID] bigint NULL DEFAULT 0,
+    [OrderQty] decimal(18,6) NULL DEFAULT 0,
+    [SupplierID] bigint NULL DEFAULT 0,
+    [CostPrice] decimal(18,6) NULL DEFAULT 0,
+    [PurchaseUOMID] bigint NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [ManuallyAddedLine] int NULL DEFAULT 0,
+    [StorageUOMID] bigint NULL DEFAULT 0,
+    [SOHQty] decimal(18,6) NULL DEFAULT 0,
+    [InTransitQty] decimal(18,6) NULL DEFAULT 0,
+    [CommittedQty] decimal(18,6) NULL DEFAULT 0,
+    [OnOrderQty] decimal(18,6) NULL DEFAULT 0,
+    [MinStockLevel] decimal(18,6) NULL DEFAULT 0,
+    [MaxStockLevel] decimal(18,6) NULL DEFAULT 0,
+    [CalcReorder] decimal(18,6) NULL DEFAULT 0,
+    [StorageConversion] decimal(18,6) NULL DEFAULT 0,
+    [StorageQty] decimal(18,6) NULL DEFAULT 0,
+    [SourceSOHQty] decimal(18,6) NULL DEFAULT 0,
+    [SourceAvailQty] decimal(18,6) NULL DEFAULT 0,
+    [OrdersOnTheWay] decimal(18,6) NULL DEFAULT 0,
+    [WIPQty] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StockReOrderDocuments] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockReOrderID] bigint NULL DEFAULT 0,
+    [DocumentID] bigint NULL DEFAULT 0,
+    [DocumentTypeID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StocktakeAccessRating] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AccessRatingID] bigint NULL DEFAULT 0,
+    [StocktakeID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StocktakeDepartment] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StocktakeID] int NULL DEFAULT 0,
+    [DepartmentID] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StocktakeProduct] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StocktakeID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StocktakeLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StocktakeID] bigint NULL DEFAULT 0,
+    [WHBatchBinID] bigint NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [GradeID] bigint NULL DEFAULT 0,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [Serial_Batch] nvarchar(255) NULL,
+    [SOHQty] decimal(18,6) NULL DEFAULT 0,
+    [CountQty] decimal(18,6) NULL DEFAULT 0,
+    [PageNo] bigint NULL DEFAULT 0,
+    [LineNo] bigint NULL DEFAULT 0,
+    [LineNotes] nvarchar(max) NULL,
+    [JobID] bigint NULL DEFAULT 0,
+    [BatchCardID] bigint NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [PreCounted] int NULL DEFAULT 0,
+    [WIPQty] decimal(18,6) NULL DEFAULT 0,
+    [ManualReason] nvarchar(255) NULL,
+    [ReasonID] bigint NULL DEFAULT 0,
+    [ProductCost] decimal(18,6) NULL DEFAULT 0,
+    [StockNotesID] nvarchar(255) NULL,
+    [AssignedToID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StocktakeLineCount] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StocktakeID] bigint NULL DEFAULT 0,
+    [StocktakeLineID] bigint NULL DEFAULT 0,
+    [CountQty] decimal(18,6) NULL DEFAULT 0,
+    [EnteredByID] bigint NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [UOMID] bigint NULL DEFAULT 0,
+    [EnteredQty] decimal(18,6) NULL DEFAULT 0,
+    [LocationID] bigint NULL DEFAULT 0,
+    [Reference] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [StocktakeWIPAffected] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StocktakeID] bigint NULL DEFAULT 0,
+    [StocktakeLineID] bigint NULL DEFAULT 0,
+    [BatchCardID] bigint NULL DEFAULT 0,
+    [JobID] bigint NULL DEFAULT 0,
+    [AlterQty] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [RMS_Transfers] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [RecordID] bigint NULL DEFAULT 0,
+    [OldWarehouseID] bigint NULL DEFAULT 0,
+    [NewWarehouseID] bigint NULL DEFAULT 0,
+    [OldLocationID] bigint NULL DEFAULT 0,
+    [NewLocationID] bigint NULL DEFAULT 0,
+    [TransferDate] datetime NULL,
+    [CompletionDate] datetime NULL,
+    [UserID] bigint NULL DEFAULT 0,
+    [Status] int NULL DEFAULT 0,
+    [CurStatusID] bigint NULL DEFAULT 0,
+    [PrevStatusID] bigint NULL DEFAULT 0,
+    [Descendants] int NULL DEFAULT 0,
+    [Details] nvarchar(max) NULL,
+    [ParentTfrID] bigint NULL DEFAULT 0,
+    [EmployeeID] bigint NULL DEFAULT 0
+)
+GO
+
+-- Put-away and picking: put-aways, manufacturing pick jobs, parts used and colours of jobs,
+-- production line groups, master batches; asset products.
+CREATE TABLE [WMS_PutAway] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PutAwayNo] nvarchar(255) NULL,
+    [PutAwayDate] datetime NULL,
+    [StatusID] bigint NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [ProductGroupID] bigint NULL DEFAULT 0,
+    [MfgJobID] bigint NULL DEFAULT 0,
+    [BatchCardID] bigint NULL DEFAULT 0,
+    [StockOrderID] bigint NULL DEFAULT 0,
+    [PurchaseOrderID] bigint NULL DEFAULT 0,
+    [SystemType] int NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0,
+    [DateEntered] datetime NULL,
+    [EnteredByID] bigint NULL DEFAULT 0,
+    [Instructions] nvarchar(max) NULL,
+    [PrintedFlag] int NULL DEFAULT 0,
+    [AssignedToID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_PutAwayLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NULL DEFAULT 0,
+    [UOMID] bigint NULL DEFAULT 0,
+    [StockQty] decimal(18,6) NULL DEFAULT 0,
+    [PickedQty] decimal(18,6) NULL DEFAULT 0,
+    [PutAwayID] bigint NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_PutAwayBatchBin] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PutAwayID] bigint NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [GradeID] bigint NULL DEFAULT 0,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [SerialBatch] nvarchar(255) NULL,
+    [StockQty] decimal(18,6) NULL DEFAULT 0,
+    [PickedQty] decimal(18,6) NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [UOMID] bigint NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [MixName] nvarchar(255) NULL,
+    [IssueNo] int NULL DEFAULT 0,
+    [StockNotesID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MFG_PickJob] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [JobID] bigint NULL DEFAULT 0,
+    [PickDate] datetime NULL,
+    [EnteredByID] bigint NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [StatusID] bigint NULL DEFAULT 0,
+    [PickQty] decimal(18,6) NULL DEFAULT 0,
+    [PickNumber] nvarchar(255) NULL,
+    [Notes] nvarchar(max) NULL,
+    [OutstandingFlag] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MFG_PickJobLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [LineNumber] nvarchar(255) NULL,
+    [PickJobID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [ProductUOMID] bigint NULL DEFAULT 0,
+    [Quantity] decimal(18,6) NULL DEFAULT 0,
+    [SOHQuantity] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MFG_PickJobBatchBin] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PickJobID] bigint NULL DEFAULT 0,
+    [PickJobLineID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [GradeID] bigint NULL DEFAULT 0,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [SerialBatch] nvarchar(255) NULL,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [Quantity] decimal(18,6) NULL DEFAULT 0,
+    [SOHQuantity] decimal(18,6) NULL DEFAULT 0,
+    [ProdWHBatchBinID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MFG_JobPartsUsed] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [JobID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [UOMID] bigint NULL DEFAULT 0,
+    [GradeID] bigint NULL DEFAULT 0,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [PickedQty] decimal(18,6) NULL DEFAULT 0,
+    [UsedQty] decimal(18,6) NULL DEFAULT 0,
+    [WorkCentreID] bigint NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [MFG_JobProductColour] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [JobID] bigint NULL DEFAULT 0,
+    [ProductColourObjectID] bigint NULL DEFAULT 0,
+    [ProductMaterialID] bigint NULL DEFAULT 0,
+    [IsAllMaterials] int NULL DEFAULT 0,
+    [ProductColourID] bigint NULL DEFAULT 0,
+    [AutoSubstituteOnChangeOfColour] int NULL DEFAULT 0,
+    [Active] int NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MFG_ProductionLineGroup] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductGroupID] bigint NULL DEFAULT 0,
+    [ProductionLineID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [VALLATRO_MasterBatch] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BatchNumber] nvarchar(255) NULL,
+    [DoNotSchedule] int NULL DEFAULT 0,
+    [EnteredByID] bigint NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [FMWorkCentreID] bigint NULL DEFAULT 0,
+    [FormulaID] bigint NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [ProcedureID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [Quantity] decimal(18,6) NULL DEFAULT 0,
+    [SalesOrderLineID] bigint NULL DEFAULT 0,
+    [ScheduleDueDate] datetime NULL,
+    [ScheduleStartDate] datetime NULL,
+    [StatusID] bigint NULL DEFAULT 0,
+    [TopMostMasterBatchID] bigint NULL DEFAULT 0,
+    [UOMID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [AMS_Product] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CategoryID] bigint NULL DEFAULT 0,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [Manufacturer] nvarchar(255) NULL,
+    [Brand] nvarchar(255) NULL,
+    [Model] nvarchar(255) NULL,
+    [BookDeprMethodID] bigint NULL DEFAULT 0,
+    [BookDeprRate] decimal(18,6) NULL DEFAULT 0,
+    [BookDeprYears] decimal(18,6) NULL DEFAULT 0,
+    [TaxDeprMethodID] bigint NULL DEFAULT 0,
+    [TaxDeprRate] decimal(18,6) NULL DEFAULT 0,
+    [TaxDeprYears] decimal(18,6) NULL DEFAULT 0,
+    [TaxSameAsBook] int NULL DEFAULT 0,
+    [Active] int NULL DEFAULT 0,
+    [GLAccountID] bigint NULL DEFAULT 0,
+    [SupplierID] bigint NULL DEFAULT 0,
+    [CreatedDate] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [AMS_Product_ML] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AMS_ProductID] bigint NULL DEFAULT 0,
+    [LanguageID] bigint NULL DEFAULT 0,
+    [Code] nvarchar(50) NULL,
+    [Description] nvarchar(255) NULL,
+    [Manufacturer] nvarchar(255) NULL,
+    [Brand] nvarchar(255) NULL,
+    [Model] nvarchar(255) NULL
+)
+GO
+
+-- What the PDAs hand the server (picks, receipts, movements, purchase orders, photos, label
+-- checks); the server queue processes and deletes them.
+CREATE TABLE [ServerCustomerOrderPick] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CustomerOrderID] bigint NULL DEFAULT 0,
+    [DispatchBinID] bigint NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [ServerCustomerOrderPickBatches] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CustomerOrderID] bigint NULL DEFAULT 0,
+    [CustomerOrderLineID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [StockBinLocationID] bigint NULL DEFAULT 0,
+    [GradeID] bigint NULL DEFAULT 0,
+    [NotesID] bigint NULL DEFAULT 0,
+    [StockNotes] nvarchar(max) NULL,
+    [QtyOrdered] decimal(18,6) NULL DEFAULT 0,
+    [QtyPicked] decimal(18,6) NULL DEFAULT 0,
+    [QtyShipped] decimal(18,6) NULL DEFAULT 0,
+    [PickedFlag] int NULL DEFAULT 0,
+    [CreateSerial] int NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [ScannedFlag] int NULL DEFAULT 0,
+    [PickUOMPickedQty] decimal(18,6) NULL DEFAULT 0,
+    [PickUOMShippedQty] decimal(18,6) NULL DEFAULT 0,
+    [PickProdAltUOMID] bigint NULL DEFAULT 0,
+    [LabelPrintCount] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerCustomerOrderPickCharges] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CustomerOrderID] bigint NULL DEFAULT 0,
+    [ChargeID] bigint NULL DEFAULT 0,
+    [ChargeQuantity] decimal(18,6) NULL DEFAULT 0,
+    [ChargeUOMID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerCustomerOrderPickShipment] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CustomerOrderID] bigint NULL DEFAULT 0,
+    [Qty] int NULL DEFAULT 0,
+    [PackageTypeID] bigint NULL DEFAULT 0,
+    [Weight] decimal(18,6) NULL DEFAULT 0,
+    [Length] decimal(18,6) NULL DEFAULT 0,
+    [Width] decimal(18,6) NULL DEFAULT 0,
+    [Height] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerCustomerOrderPickTraceOut] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CustomerOrderID] bigint NULL DEFAULT 0,
+    [CustomerOrderLineID] bigint NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [GradeID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [AuthorisedUserID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerCustomerOrderBulkPick] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BulkPickSlipID] bigint NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [DispatchBinID] bigint NULL DEFAULT 0,
+    [ShortPickFlag] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerCustomerOrderBulkPickBatches] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BulkPickSlipID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [ProductUOMID] bigint NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [GradeID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [StockBinLocationID] bigint NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [QtyPicked] decimal(18,6) NULL DEFAULT 0,
+    [QtyShipped] decimal(18,6) NULL DEFAULT 0,
+    [PickedFlag] int NULL DEFAULT 0,
+    [CrossDockFlag] int NULL DEFAULT 0,
+    [CNItemLineID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerSalesOrderBulkPick] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BulkPickSlipID] bigint NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [DispatchBinID] bigint NULL DEFAULT 0,
+    [ShortPickFlag] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerSalesOrderBulkPickBatches] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BoxNumber] int NULL DEFAULT 0,
+    [BulkPickSlipID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [GradeID] bigint NULL DEFAULT 0,
+    [QtyShipped] decimal(18,6) NULL DEFAULT 0,
+    [QtyPicked] decimal(18,6) NULL DEFAULT 0,
+    [PickedFlag] int NULL DEFAULT 0,
+    [ProductUOMID] bigint NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerStockMovementPick] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockMovementID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerStockMovementPickBatches] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockMovementID] bigint NULL DEFAULT 0,
+    [StockMovementLineID] bigint NULL DEFAULT 0,
+    [FromProdWHBatchBinID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [GradeID] bigint NULL DEFAULT 0,
+    [NewGradeID] bigint NULL DEFAULT 0,
+    [SOHQuantity] decimal(18,6) NULL DEFAULT 0,
+    [ToBinLocationID] bigint NULL DEFAULT 0,
+    [TransferQty] decimal(18,6) NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [FromSOHQtyPicked] decimal(18,6) NULL DEFAULT 0,
+    [ToSOHQtyPutAway] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerStockOrderReceipt] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockOrderID] bigint NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [IsNew] int NULL DEFAULT 0,
+    [Reference] nvarchar(255) NULL,
+    [CustomerReference] nvarchar(255) NULL,
+    [Instructions] nvarchar(max) NULL,
+    [DeliveryDocketNo] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [ServerStockOrderReceiptBatches] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockOrderID] bigint NULL DEFAULT 0,
+    [StockOrderLineID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [QtyOrdered] decimal(18,6) NULL DEFAULT 0,
+    [QtyReceived] decimal(18,6) NULL DEFAULT 0,
+    [UOMID] bigint NULL DEFAULT 0,
+    [GradeID] bigint NULL DEFAULT 0,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [ScannedFlag] int NULL DEFAULT 0,
+    [PDAStockOrderBatchDetailID] bigint NULL DEFAULT 0,
+    [StockNotesID] bigint NULL DEFAULT 0,
+    [StockNotes] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [ServerStockOrderReceiptCharges] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockOrderID] bigint NULL DEFAULT 0,
+    [ChargeID] bigint NULL DEFAULT 0,
+    [ChargeQuantity] decimal(18,6) NULL DEFAULT 0,
+    [ChargeUOMID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerStockOrderReceiptPackages] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockOrderID] bigint NULL DEFAULT 0,
+    [PackageNumberID] bigint NULL DEFAULT 0,
+    [Barcode] nvarchar(255) NULL,
+    [PalletNo] nvarchar(255) NULL,
+    [PackageTypeID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [Slipsheet] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerStockOrderAnswer] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockOrderID] bigint NULL DEFAULT 0,
+    [StockOrderLineID] bigint NULL DEFAULT 0,
+    [StockOrderBatchDetailID] bigint NULL DEFAULT 0,
+    [QuestionID] bigint NULL DEFAULT 0,
+    [DisplayOrder] int NULL DEFAULT 0,
+    [AnswerTime] datetime NULL,
+    [AnswerType] int NULL DEFAULT 0,
+    [TextAnswer] nvarchar(max) NULL,
+    [NumericAnswer] decimal(18,6) NULL DEFAULT 0,
+    [IncorrectAnswer] bit NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [StockNotesID] bigint NULL DEFAULT 0,
+    [EnteredByID] bigint NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerStockOrderPhoto] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PDAUID] nvarchar(255) NULL,
+    [StockOrderID] bigint NULL DEFAULT 0,
+    [StockOrderLineID] bigint NULL DEFAULT 0,
+    [PhotoData] varbinary(max) NULL,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0,
+    [StockOrderAnswerID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerPurchaseOrder] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PurchaseOrderID] bigint NULL DEFAULT 0,
+    [OrderNo] nvarchar(255) NULL,
+    [BackOrderNo] nvarchar(255) NULL,
+    [OrderDate] datetime NULL,
+    [DateWanted] datetime NULL,
+    [AllowBackOrderFlag] int NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [SupplierID] bigint NULL DEFAULT 0,
+    [Reference] nvarchar(255) NULL,
+    [DeliveryDocketNo] nvarchar(255) NULL,
+    [StatusID] bigint NULL DEFAULT 0,
+    [ReceiptDate] datetime NULL,
+    [UserID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerPurchaseOrderBinLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PurchaseOrderID] bigint NULL DEFAULT 0,
+    [PurchaseOrderLineID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [QtyReceived] decimal(18,6) NULL DEFAULT 0,
+    [UOMID] bigint NULL DEFAULT 0,
+    [GradeID] bigint NULL DEFAULT 0,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [BinLocationID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerLabelVerification] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ManifestID] bigint NULL DEFAULT 0,
+    [BulkSlipID] bigint NULL DEFAULT 0,
+    [ShortLabelVerifyFlag] int NULL DEFAULT 0
+)
+GO
 
 -- Finance: invoices, journals, GL
 -- The company's own details, one row (clsCompanyInfo); OperCurrencyID is the operating currency
@@ -4588,6 +8511,642 @@ INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmInvoiceUpdate_Perio
 GO
 
 
+-- Finance (the rest): invoice lines, sublines, distributions and runs, service credit lines;
+-- creditors' GL accounts, communications, journals, payments, cheques, initial loads, invoice
+-- containers and exports; debtor journals and web users; bank deposits and reconciliation; prompt
+-- payments; GL budgets and mappings; BAS, withholding and Thai tax; assets; fleets; the debug log.
+-- Types as the entity classes hold them (cls_<Table>), else as the code's SQL writes and reads them.
+CREATE TABLE [AMS_Depreciation] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AssetID] bigint NOT NULL DEFAULT 0,
+    [TranDate] datetime NULL,
+    [DeprDate] datetime NULL,
+    [GLYearID] bigint NOT NULL DEFAULT 0,
+    [GLPeriodID] bigint NOT NULL DEFAULT 0,
+    [BookDepr] float NOT NULL DEFAULT 0,
+    [BookOverride] int NOT NULL DEFAULT 0,
+    [TaxDepr] float NOT NULL DEFAULT 0,
+    [TaxOverride] int NOT NULL DEFAULT 0,
+    [IsDistributed] int NOT NULL DEFAULT 0,
+    [UserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [AMS_Transaction] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AssetID] bigint NOT NULL DEFAULT 0,
+    [TranDate] datetime NULL,
+    [TypeID] bigint NOT NULL DEFAULT 0,
+    [ParentID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [LocationID] bigint NOT NULL DEFAULT 0,
+    [DepartmentID] bigint NOT NULL DEFAULT 0,
+    [GLLocationID] bigint NOT NULL DEFAULT 0,
+    [GLAccountID] bigint NOT NULL DEFAULT 0,
+    [PurchaseDate] datetime NULL,
+    [PurchaseCost] float NOT NULL DEFAULT 0,
+    [ResidualValue] float NOT NULL DEFAULT 0,
+    [BookDeprMethodID] bigint NOT NULL DEFAULT 0,
+    [BookDeprRate] float NOT NULL DEFAULT 0,
+    [BookDeprStartDate] datetime NULL,
+    [BookDeprEndDate] datetime NULL,
+    [BookDeprInitial] float NOT NULL DEFAULT 0,
+    [TaxDeprMethodID] bigint NOT NULL DEFAULT 0,
+    [TaxDeprRate] float NOT NULL DEFAULT 0,
+    [TaxDeprStartDate] datetime NULL,
+    [TaxDeprEndDate] datetime NULL,
+    [TaxDeprInitial] float NOT NULL DEFAULT 0,
+    [UserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [CreditorCommsDetails] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CreditorID] bigint NOT NULL DEFAULT 0,
+    [ExportMailingTypeID] bigint NOT NULL DEFAULT 0,
+    [DeliveryMethodID] bigint NOT NULL DEFAULT 0,
+    [EmailTypeID] bigint NOT NULL DEFAULT 0,
+    [AttachFileFormatTypeID] bigint NOT NULL DEFAULT 0,
+    [TelephoneTypeID] bigint NOT NULL DEFAULT 0,
+    [FaxTypeID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [CreditorGLAccount] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CreditorID] bigint NOT NULL DEFAULT 0,
+    [GLAccountID] bigint NOT NULL DEFAULT 0,
+    [GLLocationID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [DebugLog] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [LogWhen] datetime NULL,
+    [Version] nvarchar(255) NULL,
+    [FilePath] nvarchar(255) NULL,
+    [LineNumber] int NOT NULL DEFAULT 0,
+    [MemberName] nvarchar(255) NULL,
+    [CallStack] nvarchar(max) NULL,
+    [DebugMessage] nvarchar(max) NULL,
+    [MachineName] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [FleetLink] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [FMS_BankDeposit] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DepositNo] nvarchar(255) NULL,
+    [DepositDate] datetime NULL,
+    [BankAccountID] bigint NOT NULL DEFAULT 0,
+    [UserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_BankReconciliation] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [FolioNo] nvarchar(255) NULL,
+    [ReconciliationNo] nvarchar(255) NULL,
+    [StatementNo] nvarchar(255) NULL,
+    [StatementDate] datetime NULL,
+    [OpeningBalance] float NOT NULL DEFAULT 0,
+    [ClosingBalance] float NOT NULL DEFAULT 0,
+    [BankAccountID] bigint NOT NULL DEFAULT 0,
+    [CreatedDate] datetime NULL,
+    [CreatedByUserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUpdatedByUserID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [OpeningDate] datetime NULL,
+    [BankDeposits] float NOT NULL DEFAULT 0,
+    [BankWithdrawals] float NOT NULL DEFAULT 0,
+    [GLAccountID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_BankReconciliation_Detail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BankReconciliationID] bigint NOT NULL DEFAULT 0,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [ReferenceTypeID] bigint NOT NULL DEFAULT 0,
+    [StatementDate] datetime NULL
+)
+GO
+
+CREATE TABLE [FMS_BAS_ManualEntry] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BASPeriodID] bigint NOT NULL DEFAULT 0,
+    [BASCategoryID] bigint NOT NULL DEFAULT 0,
+    [DocTypeID] bigint NOT NULL DEFAULT 0,
+    [DocNo] nvarchar(255) NULL,
+    [DocDate] datetime NULL,
+    [RefCode] nvarchar(255) NULL,
+    [RefName] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [NetAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [GSTAmount] float NOT NULL DEFAULT 0,
+    [GSTFreeAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [GrossAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [CreatedByUserID] bigint NOT NULL DEFAULT 0,
+    [CreatedDate] datetime NULL,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [FMS_CashReceiptsLines] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CashReceiptsHeaderID] bigint NOT NULL DEFAULT 0,
+    [DocRefTypeID] bigint NOT NULL DEFAULT 0,
+    [DocRefID] bigint NOT NULL DEFAULT 0,
+    [AmountPaid] decimal(18,6) NOT NULL DEFAULT 0,
+    [DiscountAllowed] decimal(18,6) NOT NULL DEFAULT 0,
+    [Adjustments] decimal(18,6) NOT NULL DEFAULT 0,
+    [WithholdingTaxAmount] float NOT NULL DEFAULT 0,
+    [GUID] nvarchar(50) NULL
+)
+GO
+
+CREATE TABLE [FMS_ChequeRegister] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ChequeNo] nvarchar(255) NULL,
+    [BankAccountID] bigint NOT NULL DEFAULT 0,
+    [CreditorID] bigint NOT NULL DEFAULT 0,
+    [ChequeDate] datetime NULL,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [Amount] decimal(18,6) NOT NULL DEFAULT 0,
+    [StatusChangedBy] bigint NOT NULL DEFAULT 0,
+    [WrittenBy] bigint NOT NULL DEFAULT 0,
+    [WrittenTxnDate] datetime NULL,
+    [CreatedDate] datetime NULL,
+    [CreatedBy] bigint NOT NULL DEFAULT 0,
+    [ChequeRunID] bigint NOT NULL DEFAULT 0,
+    [ChequeTypeID] bigint NOT NULL DEFAULT 0,
+    [PromptPaymentID] bigint NOT NULL DEFAULT 0,
+    [RemittanceNotPrint] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_CreditorInitialLoad] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Reference] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [FMS_CreditorInvoiceContainer] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CreditorInvoiceID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [ContainerNo] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [FMS_CreditorInvoiceExportHeader] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Export_Number] nvarchar(255) NULL,
+    [Invoice_Type] int NOT NULL DEFAULT 0,
+    [Export_TypeID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_CreditorInvoiceExportLines] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [HeaderID] bigint NOT NULL DEFAULT 0,
+    [CreditorInvID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_CreditorJournal] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [JournalNo] nvarchar(255) NULL,
+    [InvoiceID] bigint NOT NULL DEFAULT 0,
+    [ReasonID] bigint NOT NULL DEFAULT 0,
+    [JournalUpdated] int NOT NULL DEFAULT 0,
+    [IsDistributed] int NOT NULL DEFAULT 0,
+    [CreditorID] bigint NOT NULL DEFAULT 0,
+    [Amount] float NOT NULL DEFAULT 0,
+    [JournalDate] datetime NULL,
+    [DueDate] datetime NULL,
+    [GLPeriodID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [CurrencyID] bigint NOT NULL DEFAULT 0,
+    [ExchangeRate] float NOT NULL DEFAULT 0,
+    [Reference] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [FMS_CreditorJournalDist] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CreditorJournalID] bigint NOT NULL DEFAULT 0,
+    [GL_AccountID] bigint NOT NULL DEFAULT 0,
+    [GL_LocationID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NULL,
+    [Amount] float NOT NULL DEFAULT 0,
+    [ForeignAmount] float NOT NULL DEFAULT 0,
+    [CurrencyID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_CreditorMonthlyMovement] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CreditorID] bigint NOT NULL DEFAULT 0,
+    [GLPeriodID] bigint NOT NULL DEFAULT 0,
+    [MTDInvoices] decimal(18,6) NOT NULL DEFAULT 0,
+    [MTDCredits] decimal(18,6) NOT NULL DEFAULT 0,
+    [MTDPayments] decimal(18,6) NOT NULL DEFAULT 0,
+    [MTDJournals] decimal(18,6) NOT NULL DEFAULT 0,
+    [CurrencyID] bigint NOT NULL DEFAULT 0,
+    [MTDAdjustments] decimal(18,6) NOT NULL DEFAULT 0,
+    [MTDWithholdingTax] decimal(18,6) NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_CreditorPayment_Bulk] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [FolioNo] nvarchar(255) NULL,
+    [PaymentNo] nvarchar(255) NULL,
+    [PaymentDate] datetime NULL,
+    [PaymentsDueUptoDate] datetime NULL,
+    [CreditorGroupID] bigint NOT NULL DEFAULT 0,
+    [CreditorID] bigint NOT NULL DEFAULT 0,
+    [PaymentReference] nvarchar(255) NULL,
+    [TotalAmount] float NOT NULL DEFAULT 0,
+    [DirectDebit_EFT_AccountID] bigint NOT NULL DEFAULT 0,
+    [DirectDebit_Manual_AccountID] bigint NOT NULL DEFAULT 0,
+    [Cheque_Auto_AccountID] bigint NOT NULL DEFAULT 0,
+    [Cheque_Manual_AccountID] bigint NOT NULL DEFAULT 0,
+    [CreditCard_AccountID] bigint NOT NULL DEFAULT 0,
+    [Cash_AccountID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [CreatedBy] bigint NOT NULL DEFAULT 0,
+    [LastUpdatedBy] bigint NOT NULL DEFAULT 0,
+    [ApprovedBy] bigint NOT NULL DEFAULT 0,
+    [CreatedDate] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [ApprovedDate] datetime NULL,
+    [InvoiceDate] datetime NULL
+)
+GO
+
+CREATE TABLE [FMS_CreditorPaymentsHeader] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CreditorID] bigint NOT NULL DEFAULT 0,
+    [PaymentDate] datetime NULL,
+    [PaymentNo] nvarchar(255) NULL,
+    [PaymentReference] nvarchar(255) NULL,
+    [TotalAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [PaymentMethodID] bigint NOT NULL DEFAULT 0,
+    [BulkPaymentID] bigint NOT NULL DEFAULT 0,
+    [ChequeID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_CreditorPaymentsLines] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PaymentReference] nvarchar(255) NULL,
+    [AmountPaid] decimal(18,6) NOT NULL DEFAULT 0,
+    [CreditorPaymentsHeaderID] bigint NOT NULL DEFAULT 0,
+    [DocRefTypeID] bigint NOT NULL DEFAULT 0,
+    [DocRefID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_CreditorYearlyMovement] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CreditorID] bigint NOT NULL DEFAULT 0,
+    [GLYearID] bigint NOT NULL DEFAULT 0,
+    [YTDInvoices] decimal(18,6) NOT NULL DEFAULT 0,
+    [YTDCredits] decimal(18,6) NOT NULL DEFAULT 0,
+    [YTDReceipts] decimal(18,6) NOT NULL DEFAULT 0,
+    [YTDJournals] decimal(18,6) NOT NULL DEFAULT 0,
+    [YTDWithholdingTax] decimal(18,6) NOT NULL DEFAULT 0,
+    [YTDAdjustments] decimal(18,6) NOT NULL DEFAULT 0,
+    [CurrentBalance] decimal(18,6) NOT NULL DEFAULT 0,
+    [CurrencyID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_DebtorJournal] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [JournalNo] nvarchar(255) NULL,
+    [InvoiceID] bigint NOT NULL DEFAULT 0,
+    [ReasonID] bigint NOT NULL DEFAULT 0,
+    [JournalUpdated] bigint NOT NULL DEFAULT 0,
+    [IsDistributed] int NOT NULL DEFAULT 0,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [Amount] float NOT NULL DEFAULT 0,
+    [JournalDate] datetime NULL,
+    [DueDate] datetime NULL,
+    [GLPeriodID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [CurrencyID] bigint NOT NULL DEFAULT 0,
+    [ExchangeRate] float NOT NULL DEFAULT 0,
+    [Reference] nvarchar(255) NULL,
+    [GUID] nvarchar(50) NULL
+)
+GO
+
+CREATE TABLE [FMS_DebtorJournalDist] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DebtorJournalID] bigint NOT NULL DEFAULT 0,
+    [GL_AccountID] bigint NOT NULL DEFAULT 0,
+    [GL_LocationID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NULL,
+    [Amount] float NOT NULL DEFAULT 0,
+    [ForeignAmount] float NOT NULL DEFAULT 0,
+    [CurrencyID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_GL_Budget] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [GLYearID] bigint NOT NULL DEFAULT 0,
+    [GLAccountID] bigint NOT NULL DEFAULT 0,
+    [GLLocationID] bigint NOT NULL DEFAULT 0,
+    [BudgetAmount] decimal(18,6) NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_GL_MappingHeader] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [GLMappingTypeID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_GL_MappingLines] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Extrend_GL_Acct] nvarchar(255) NULL,
+    [Extrend_GL_Loc] nvarchar(255) NULL,
+    [GL_LocationID] bigint NOT NULL DEFAULT 0,
+    [GL_AccountID] bigint NOT NULL DEFAULT 0,
+    [GL_MappingHeaderID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_InvoiceDistribution] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [InvoiceHeaderID] bigint NOT NULL DEFAULT 0,
+    [GL_LocationID] bigint NOT NULL DEFAULT 0,
+    [GL_AccountID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NULL,
+    [Amount] float NOT NULL DEFAULT 0,
+    [ForeignAmount] float NOT NULL DEFAULT 0,
+    [CurrencyID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_InvoiceLines] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [InvoiceHeaderID] bigint NOT NULL DEFAULT 0,
+    [Amount] float NOT NULL DEFAULT 0,
+    [DateField1] datetime NULL,
+    [DateField2] datetime NULL,
+    [FlagField1] int NOT NULL DEFAULT 0,
+    [FlagField2] int NOT NULL DEFAULT 0,
+    [FlagField3] int NOT NULL DEFAULT 0,
+    [LineID] bigint NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [NumField1] bigint NOT NULL DEFAULT 0,
+    [NumField10] float NOT NULL DEFAULT 0,
+    [NumField2] float NOT NULL DEFAULT 0,
+    [NumField3] float NOT NULL DEFAULT 0,
+    [NumField4] float NOT NULL DEFAULT 0,
+    [NumField5] float NOT NULL DEFAULT 0,
+    [NumField6] float NOT NULL DEFAULT 0,
+    [NumField7] float NOT NULL DEFAULT 0,
+    [NumField8] float NOT NULL DEFAULT 0,
+    [NumField9] float NOT NULL DEFAULT 0,
+    [Qty] float NOT NULL DEFAULT 0,
+    [TextField1] nvarchar(255) NULL,
+    [TextField10] nvarchar(255) NULL,
+    [TextField11] nvarchar(255) NULL,
+    [TextField12] nvarchar(255) NULL,
+    [TextField13] nvarchar(255) NULL,
+    [TextField14] nvarchar(255) NULL,
+    [TextField15] nvarchar(255) NULL,
+    [TextField2] nvarchar(255) NULL,
+    [TextField3] nvarchar(255) NULL,
+    [TextField4] nvarchar(255) NULL,
+    [TextField5] nvarchar(255) NULL,
+    [TextField6] nvarchar(255) NULL,
+    [TextField7] nvarchar(255) NULL,
+    [TextField8] nvarchar(255) NULL,
+    [TextField9] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [FMS_InvoiceRun] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [RunNo] nvarchar(255) NULL,
+    [RunTypeID] bigint NOT NULL DEFAULT 0,
+    [RunDate] datetime NULL,
+    [FromDate] datetime NULL,
+    [UpToDate] datetime NULL,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [Invoiced] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_InvoiceSublines] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [InvoiceLineID] bigint NOT NULL DEFAULT 0,
+    [LineID] bigint NOT NULL DEFAULT 0,
+    [TextField1] nvarchar(255) NULL,
+    [TextField2] nvarchar(255) NULL,
+    [TextField3] nvarchar(255) NULL,
+    [TextField4] nvarchar(255) NULL,
+    [TextField5] nvarchar(255) NULL,
+    [NumField1] float NOT NULL DEFAULT 0,
+    [NumField2] float NOT NULL DEFAULT 0,
+    [NumField3] float NOT NULL DEFAULT 0,
+    [NumField4] float NOT NULL DEFAULT 0,
+    [NumField5] float NOT NULL DEFAULT 0,
+    [NumField6] float NOT NULL DEFAULT 0,
+    [NumField7] float NOT NULL DEFAULT 0,
+    [DocumentLineID] bigint NOT NULL DEFAULT 0,
+    [NumField10] float NOT NULL DEFAULT 0,
+    [NumField8] float NOT NULL DEFAULT 0,
+    [NumField9] float NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_PromptPayment] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AddressID] bigint NOT NULL DEFAULT 0,
+    [Amount] float NOT NULL DEFAULT 0,
+    [BankAccountID] bigint NOT NULL DEFAULT 0,
+    [ChequeID] bigint NOT NULL DEFAULT 0,
+    [CompBranch] nvarchar(255) NULL,
+    [GLPeriodID] bigint NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [PayeeName] nvarchar(255) NULL,
+    [PaymentDate] datetime NULL,
+    [PaymentMethodID] bigint NOT NULL DEFAULT 0,
+    [PaymentNo] nvarchar(255) NULL,
+    [PaymentRef] nvarchar(255) NULL,
+    [TaxID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_PromptPaymentDist] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PromptPaymentID] bigint NOT NULL DEFAULT 0,
+    [GL_LocationID] bigint NOT NULL DEFAULT 0,
+    [GL_AccountID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NULL,
+    [Amount] float NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_PromptPaymentLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Reference] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [Amount] float NOT NULL DEFAULT 0,
+    [PromptPaymentID] bigint NOT NULL DEFAULT 0,
+    [InvoiceDate] datetime NULL,
+    [GSTAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [BASCategoryID] bigint NOT NULL DEFAULT 0,
+    [CategoryID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_ReconciliationExtra] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BankAccountID] bigint NOT NULL DEFAULT 0,
+    [TypeID] bigint NOT NULL DEFAULT 0,
+    [TranDate] datetime NULL,
+    [ReconciliatedFlag] int NOT NULL DEFAULT 0,
+    [GLAccountID] bigint NOT NULL DEFAULT 0,
+    [GLLocationID] bigint NOT NULL DEFAULT 0,
+    [Amount] float NOT NULL DEFAULT 0,
+    [TaxAmount] float NOT NULL DEFAULT 0,
+    [TaxRate] float NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NULL,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [GLPeriodID] bigint NOT NULL DEFAULT 0,
+    [DocNumber] nvarchar(255) NULL,
+    [RefCode] nvarchar(255) NULL,
+    [RefName] nvarchar(255) NULL,
+    [ABN] nvarchar(255) NULL,
+    [CompBranch] nvarchar(255) NULL,
+    [BAS_CategoryID] bigint NOT NULL DEFAULT 0,
+    [BasGSTFreeAmount] float NOT NULL DEFAULT 0,
+    [BankReconciliationID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_ReplacementDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [InvoiceID] bigint NOT NULL DEFAULT 0,
+    [OrigInvoiceID] bigint NOT NULL DEFAULT 0,
+    [OrigUpdated] int NOT NULL DEFAULT 0,
+    [ReasonID] bigint NOT NULL DEFAULT 0,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [ReplacementDate] datetime NULL
+)
+GO
+
+CREATE TABLE [FMS_WithholdingTax] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [RefType] int NOT NULL DEFAULT 0,
+    [RefID] bigint NOT NULL DEFAULT 0,
+    [TaxID] bigint NOT NULL DEFAULT 0,
+    [TaxRate] float NOT NULL DEFAULT 0,
+    [WTAmount] float NOT NULL DEFAULT 0,
+    [PaymentAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [InvoiceID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_WithholdingTaxForm] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CompBranch] nvarchar(255) NULL,
+    [PNDTypeID] bigint NOT NULL DEFAULT 0,
+    [TaxID] bigint NOT NULL DEFAULT 0,
+    [WTFormNumber] nvarchar(255) NULL,
+    [RefType] int NOT NULL DEFAULT 0,
+    [RefID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ThaiTax_Detail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [GLPeriodID] bigint NOT NULL DEFAULT 0,
+    [TaxCategory] int NOT NULL DEFAULT 0,
+    [TaxCodeID] bigint NOT NULL DEFAULT 0,
+    [GrossAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [NetAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [TaxAmount] float NOT NULL DEFAULT 0,
+    [Percentage] float NOT NULL DEFAULT 0,
+    [DocTypeID] bigint NOT NULL DEFAULT 0,
+    [DocID] bigint NOT NULL DEFAULT 0,
+    [DocDate] datetime NULL,
+    [RefID] bigint NOT NULL DEFAULT 0,
+    [RefCode] nvarchar(255) NULL,
+    [RefName] nvarchar(255) NULL,
+    [TaxIDCode] nvarchar(255) NULL,
+    [CompBranch] nvarchar(255) NULL,
+    [TxnDate] datetime NULL,
+    [Claimable] int NOT NULL DEFAULT 0,
+    [Individual] int NOT NULL DEFAULT 0,
+    [Overseas] int NOT NULL DEFAULT 0,
+    [PNDType] int NOT NULL DEFAULT 0,
+    [Status] int NOT NULL DEFAULT 0,
+    [ReplDetailID] bigint NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [ThaiTax_ManualEntry] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ManualTaxNo] nvarchar(255) NULL,
+    [GLPeriodID] bigint NOT NULL DEFAULT 0,
+    [TaxCategory] int NOT NULL DEFAULT 0,
+    [TaxCodeID] bigint NOT NULL DEFAULT 0,
+    [GrossAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [NetAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [TaxAmount] float NOT NULL DEFAULT 0,
+    [Percentage] float NOT NULL DEFAULT 0,
+    [TaxFreeAmount] float NOT NULL DEFAULT 0,
+    [TaxFreeCodeID] bigint NOT NULL DEFAULT 0,
+    [DocTypeID] bigint NOT NULL DEFAULT 0,
+    [DocNo] nvarchar(255) NULL,
+    [DocDate] datetime NULL,
+    [RefCode] nvarchar(255) NULL,
+    [RefName] nvarchar(255) NULL,
+    [TaxIDCode] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [WebUserDebtor] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [WebUserID] bigint NOT NULL DEFAULT 0,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [IsDefault] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_ServiceCreditLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [LineTotal] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargeTypeID] bigint NOT NULL DEFAULT 0,
+    [ServiceCreditID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+
 -- Manufacturing: BOM, jobs, batch cards
 
 CREATE TABLE [MFG_BOM] (
@@ -4772,6 +9331,377 @@ INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BATCH
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BATCH_CARD_STATUS', 'HOLD', 'Hold', 11)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BATCH_CARD_STATUS', 'SCHEDULE', 'Schedule', 12)
 GO
+
+-- Manufacturing (the rest): job operations, completions, time cards and external movements;
+-- routings and standard comments; chassis and floor plans; QA properties and questions; formula
+-- containers, costs and history; batch plans and batch card staff; employees' other languages;
+-- the exceptions of job status imports.
+CREATE TABLE [Employee_ML] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [EmployeeID] bigint NOT NULL DEFAULT 0,
+    [LanguageID] bigint NOT NULL DEFAULT 0,
+    [EmployeeNo] nvarchar(255) NULL,
+    [Name] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [ManifestLineImportExceptions] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ManifestLineID] bigint NOT NULL DEFAULT 0,
+    [RawDataLine] nvarchar(max) NULL,
+    [ErrorMessage] nvarchar(max) NULL,
+    [FileName] nvarchar(255) NULL,
+    [LogWhen] datetime NULL,
+    [ManifestLineImportExceptionTypeID] bigint NOT NULL DEFAULT 0,
+    [IsExceptionCleared] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MFG_Chassis] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [JobID] bigint NOT NULL DEFAULT 0,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [Notes] nvarchar(max) NULL,
+    [SalesOrderLineID] bigint NOT NULL DEFAULT 0,
+    [PlyColourID] bigint NOT NULL DEFAULT 0,
+    [CushionColourID] bigint NOT NULL DEFAULT 0,
+    [Awning] int NOT NULL DEFAULT 0,
+    [ChassisTypeID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [CreatedBy] bigint NOT NULL DEFAULT 0,
+    [CreatedDate] datetime NULL,
+    [LastUpdatedBy] bigint NOT NULL DEFAULT 0,
+    [LastUpdatedDate] datetime NULL
+)
+GO
+
+CREATE TABLE [MFG_FloorPlan] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [SecondDescription] nvarchar(255) NULL,
+    [Notes] nvarchar(max) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [CreatedBy] bigint NOT NULL DEFAULT 0,
+    [CreatedDate] datetime NULL,
+    [LastUpdatedBy] bigint NOT NULL DEFAULT 0,
+    [LastUpdatedDate] datetime NULL
+)
+GO
+
+CREATE TABLE [MFG_JobCompleteLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CompleteDate] datetime NULL,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [Quantity] float NOT NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [UseByDate] datetime NULL,
+    [BinLocationID] bigint NOT NULL DEFAULT 0,
+    [Comment] nvarchar(max) NULL,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [EmployeeID] bigint NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [JobID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MFG_JobExtMovement] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [JobID] bigint NOT NULL DEFAULT 0,
+    [OperationID] bigint NOT NULL DEFAULT 0,
+    [ReadyQty] float NOT NULL DEFAULT 0,
+    [OffsiteQty] float NOT NULL DEFAULT 0,
+    [ProcessedQty] float NOT NULL DEFAULT 0,
+    [SurplusQty] float NOT NULL DEFAULT 0,
+    [DateRequired] datetime NULL
+)
+GO
+
+CREATE TABLE [MFG_JobOperation] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [OperationNo] int NOT NULL DEFAULT 0,
+    [WorkCentreID] bigint NOT NULL DEFAULT 0,
+    [OperationDesc] nvarchar(255) NULL,
+    [SetupHours] float NOT NULL DEFAULT 0,
+    [FabricationHours] float NOT NULL DEFAULT 0,
+    [ActualSetupHours] float NOT NULL DEFAULT 0,
+    [ActualFabHours] float NOT NULL DEFAULT 0,
+    [JobID] bigint NOT NULL DEFAULT 0,
+    [BOMNodeID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [Quantity] float NOT NULL DEFAULT 0,
+    [ProductDesc] nvarchar(255) NULL,
+    [RoutingOpID] bigint NOT NULL DEFAULT 0,
+    [ProcessUnitCost] float NOT NULL DEFAULT 0,
+    [ProcessTotalCost] float NOT NULL DEFAULT 0,
+    [StartDate] datetime NULL,
+    [EndDate] datetime NULL,
+    [ActualHours] decimal(18,6) NOT NULL DEFAULT 0,
+    [OperationStatusID] bigint NOT NULL DEFAULT 0,
+    [BlockText] nvarchar(max) NULL,
+    [OriginalProductID] bigint NOT NULL DEFAULT 0,
+    [WastagePercentApplied] decimal(18,6) NOT NULL DEFAULT 0,
+    [MoveTo] nvarchar(255) NULL,
+    [DrawingReference] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [MFG_RoutingDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BOMID] bigint NOT NULL DEFAULT 0,
+    [IssueNo] int NOT NULL DEFAULT 0,
+    [DefaultEntry] int NOT NULL DEFAULT 0,
+    [BatchSize] decimal(18,6) NOT NULL DEFAULT 0,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [FGWarehouseID] bigint NOT NULL DEFAULT 0,
+    [BudgetHours] decimal(18,6) NOT NULL DEFAULT 0,
+    [BudgetAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [DebitMaterial] int NOT NULL DEFAULT 0,
+    [CreditFinishedGoods] int NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [WorkCentreID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [MFG_RoutingOperation] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [OperationNo] int NOT NULL DEFAULT 0,
+    [WorkCentreID] bigint NOT NULL DEFAULT 0,
+    [OperationDesc] nvarchar(255) NULL,
+    [SetupHours] decimal(18,6) NOT NULL DEFAULT 0,
+    [FabricationHours] decimal(18,6) NOT NULL DEFAULT 0,
+    [RoutingDetailID] bigint NOT NULL DEFAULT 0,
+    [BOMNodeID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [Quantity] float NOT NULL DEFAULT 0,
+    [ProductDesc] nvarchar(255) NULL,
+    [ProcessUnitCost] float NOT NULL DEFAULT 0,
+    [ProcessTotalCost] float NOT NULL DEFAULT 0,
+    [DrawingReference] nvarchar(255) NULL,
+    [UnitLength] decimal(18,6) NOT NULL DEFAULT 0,
+    [UnitWidth] decimal(18,6) NOT NULL DEFAULT 0,
+    [UnitCount] decimal(18,6) NOT NULL DEFAULT 0,
+    [OperationTypeID] bigint NOT NULL DEFAULT 0,
+    [CommentID] bigint NOT NULL DEFAULT 0,
+    [BlockText] nvarchar(max) NULL,
+    [MoveTo] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [MFG_StdComment] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [BlockText] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [MFG_StdComment_ML] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StdCommentID] bigint NOT NULL DEFAULT 0,
+    [LanguageID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MFG_TimeCard] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [JobID] bigint NOT NULL DEFAULT 0,
+    [EmployeeID] bigint NOT NULL DEFAULT 0,
+    [WorkCentreID] bigint NOT NULL DEFAULT 0,
+    [TimeCardDate] datetime NULL,
+    [NormalHours] float NOT NULL DEFAULT 0,
+    [TimeHalfHours] float NOT NULL DEFAULT 0,
+    [DoubleHours] float NOT NULL DEFAULT 0,
+    [UpdatedFlag] int NOT NULL DEFAULT 0,
+    [BatchCardID] bigint NOT NULL DEFAULT 0,
+    [ShiftID] bigint NOT NULL DEFAULT 0,
+    [WorkedFullShiftFlag] int NOT NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [DateUpdated] datetime NULL,
+    [UpdatedByID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MFG_WorkCentreBins] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BinLocationFromID] bigint NOT NULL DEFAULT 0,
+    [BinLocationToID] bigint NOT NULL DEFAULT 0,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [WorkCentreID] bigint NOT NULL DEFAULT 0,
+    [Ranking] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [QA_MasterProperties] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SectionPID] bigint NOT NULL DEFAULT 0,
+    [CategoryPID] bigint NOT NULL DEFAULT 0,
+    [SectionText] nvarchar(255) NULL,
+    [CategoryText] nvarchar(255) NULL,
+    [Property] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [ValueTypePID] bigint NOT NULL DEFAULT 0,
+    [ExampleTextValue] nvarchar(255) NULL,
+    [ValueRequiredFlag] int NOT NULL DEFAULT 0,
+    [DisplayOrder] float NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [ShortDesc] nvarchar(255) NULL,
+    [UnitTypeID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [QA_PropertySet] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL
+)
+GO
+
+CREATE TABLE [QA_PropertySetLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PropertySetID] bigint NOT NULL DEFAULT 0,
+    [LineNo] int NOT NULL DEFAULT 0,
+    [MasterPropertyID] bigint NOT NULL DEFAULT 0,
+    [DisplayOrder] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [QA_PropertyValue] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [SupplierID] bigint NOT NULL DEFAULT 0,
+    [Serial_Batch] nvarchar(255) NULL,
+    [MfgDate] datetime NULL,
+    [UseByDate] datetime NULL,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [QA_PropertyValueLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PropertyValueID] bigint NOT NULL DEFAULT 0,
+    [MasterPropertyID] bigint NOT NULL DEFAULT 0,
+    [LineNo] int NOT NULL DEFAULT 0,
+    [ValueText] nvarchar(255) NULL,
+    [ValueNumber] float NOT NULL DEFAULT 0,
+    [ValueNotes] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [QA_Question] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [ReferenceTypeID] bigint NOT NULL DEFAULT 0,
+    [Question] nvarchar(255) NULL,
+    [AnswerType] int NOT NULL DEFAULT 0,
+    [ExpectedAnswerFrom] float NOT NULL DEFAULT 0,
+    [ExpectedAnswerTo] float NOT NULL DEFAULT 0,
+    [AnswerRequiredFlag] int NOT NULL DEFAULT 0,
+    [SpawnCorrectQuestionID] bigint NOT NULL DEFAULT 0,
+    [SpawnIncorrectQuestionID] bigint NOT NULL DEFAULT 0,
+    [IncorrectPrompt] nvarchar(255) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [LastUpdatedByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [DataFieldLinkID] bigint NOT NULL DEFAULT 0,
+    [IncorrectAnswerGradeID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [QA_QuestionSetLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [QuestionSetID] bigint NOT NULL DEFAULT 0,
+    [LineNo] int NOT NULL DEFAULT 0,
+    [QuestionID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [VALLATRO_BatchCardStaffEmployee] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [EmployeeID] bigint NOT NULL DEFAULT 0,
+    [EndDateTime] datetime NULL,
+    [StartDateTime] datetime NULL,
+    [WorkCentreID] bigint NOT NULL DEFAULT 0,
+    [ShiftID] bigint NOT NULL DEFAULT 0,
+    [ShiftStartDate] datetime NULL
+)
+GO
+
+CREATE TABLE [VALLATRO_BatchPlanHeader] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TopMostMasterBatchID] bigint NOT NULL DEFAULT 0,
+    [MasterBatchID] bigint NOT NULL DEFAULT 0,
+    [BatchCardID] bigint NOT NULL DEFAULT 0,
+    [UsingStartDate] datetime NULL,
+    [UsingDueDate] datetime NULL,
+    [UsingStartASAP] bigint NOT NULL DEFAULT 0,
+    [UsingHaveReadyBy] bigint NOT NULL DEFAULT 0,
+    [DateScheduleRun] datetime NULL,
+    [ScheduledByUserID] bigint NOT NULL DEFAULT 0,
+    [DateScheduleUpdated] datetime NULL,
+    [UpdatedByUserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [VALLATRO_Container] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [Type] nvarchar(255) NULL,
+    [Capacity] decimal(18,6) NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [KiloCapacityFlag] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [VALLATRO_FormulaContainer] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [FormulaID] bigint NOT NULL DEFAULT 0,
+    [ContainerID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [VALLATRO_FormulaCost] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [FormulaID] bigint NOT NULL DEFAULT 0,
+    [CostID] bigint NOT NULL DEFAULT 0,
+    [CostValue] float NOT NULL DEFAULT 0,
+    [ParentProductID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [VALLATRO_FormulaHistory] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [LogWhen] datetime NULL,
+    [Action] bigint NOT NULL DEFAULT 0,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [FormulaID] bigint NOT NULL DEFAULT 0
+)
+GO
+
 
 -- Messaging and integration: e-mail, notifications, imports
 
