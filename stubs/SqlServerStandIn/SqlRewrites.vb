@@ -252,65 +252,158 @@ Friend Module SqlRewrites
 
 #End Region
 
-#Region "Scalar functions of the schema"
+#Region "Functions and procedures of the schema"
 
-    ''' <summary>A scalar function that a schema script creates: its parameters and the expression it returns.</summary>
-    Friend Class ScalarFunction
+    Friend Enum RoutineKind
+        Scalar
+        Table
+        Procedure
+    End Enum
+
+    ''' <summary>
+    ''' A function or procedure that a schema script creates: its parameters (with their defaults,
+    ''' Nothing for none, and OUTPUT marks) and its body: the expression a scalar function returns,
+    ''' the SELECT a table function returns, or a procedure's statements.
+    ''' </summary>
+    Friend Class Routine
+        Public Kind As RoutineKind
         Public ReadOnly Parameters As New List(Of String)
+        Public ReadOnly Defaults As New List(Of String)
+        Public ReadOnly Outputs As New List(Of Boolean)
         Public Body As String
+        ''' <summary>A table function's column names, read once (see InlineFunctions).</summary>
+        Public Columns As List(Of String)
     End Class
 
     ''' <summary>
-    ''' CREATE FUNCTION name (@a type, ..) RETURNS type AS BEGIN RETURN expression END (a masked
-    ''' batch): its name, and the function with its expression as written; Nothing for any other form.
+    ''' CREATE FUNCTION name (@a type, ..) RETURNS type AS BEGIN RETURN expression END,
+    ''' CREATE FUNCTION name (@a type, ..) RETURNS TABLE AS RETURN [(]SELECT ..[)] or
+    ''' CREATE PROC[EDURE] name [(]@a type [= default] [OUTPUT], ..[)] AS statements (a masked
+    ''' batch): its name and the routine; Nothing for any other batch.
     ''' </summary>
-    Friend Function ParseCreateFunction(ByVal mskSQL As MaskedSql, ByRef sName As String) As ScalarFunction
-        Dim mtcCreate As Match = Regex.Match(mskSQL.Text, "^\s*CREATE\s+FUNCTION\s+(?:dbo\s*\.\s*)?(\x02\d+\x02|\w+)\s*\((.*?)\)\s*RETURNS\s+\w+\s*(?:\([^)]*\))?\s*(?:WITH\s+\w+\s*)?AS\s+BEGIN\s+RETURN\s*(.*?)\s*;?\s*END\s*;?\s*$", RX_OPT Or RegexOptions.Singleline)
+    Friend Function ParseCreateRoutine(ByVal mskSQL As MaskedSql, ByRef sName As String) As Routine
+        Dim mtcCreate As Match = Regex.Match(mskSQL.Text, "^\s*CREATE\s+(FUNCTION|PROC(?:EDURE)?)\s+(?:dbo\s*\.\s*)?(\x02\d+\x02|\w+)", RX_OPT)
         If Not mtcCreate.Success Then Return Nothing
-        sName = Unmask(mtcCreate.Groups(1).Value, mskSQL).Trim("["c, "]"c, """"c)
-        Dim fncReturn As New ScalarFunction With {.Body = Unmask(mtcCreate.Groups(3).Value, mskSQL)}
-        For Each mtcParameter As Match In Regex.Matches(mtcCreate.Groups(2).Value, "@\w+")
-            fncReturn.Parameters.Add(mtcParameter.Value)
+        sName = Unmask(mtcCreate.Groups(2).Value, mskSQL).Trim("["c, "]"c, """"c)
+        Dim sRest As String = mskSQL.Text.Substring(mtcCreate.Length)
+        Dim rtnReturn As New Routine With {.Kind = RoutineKind.Procedure}
+        Dim mtcBody As Match
+        If mtcCreate.Groups(1).Value.ToUpperInvariant() = "FUNCTION" Then
+            mtcBody = Regex.Match(sRest, "^\s*\((.*?)\)\s*RETURNS\s+(\w+)\s*(?:\([^)]*\))?\s*(?:WITH\s+\w+\s*)?AS\s+(?:BEGIN\s+)?RETURN\s*(.*?)\s*;?\s*(?:END\s*;?\s*)?$", RX_OPT Or RegexOptions.Singleline)
+            If Not mtcBody.Success Then Return Nothing
+            rtnReturn.Kind = If(mtcBody.Groups(2).Value.Equals("TABLE", StringComparison.OrdinalIgnoreCase), RoutineKind.Table, RoutineKind.Scalar)
+            rtnReturn.Body = mtcBody.Groups(3).Value
+            ' A table function's SELECT stands in a FROM without its brackets.
+            Dim iClose As Integer
+            If rtnReturn.Kind = RoutineKind.Table AndAlso rtnReturn.Body.StartsWith("(") Then
+                SplitArguments(rtnReturn.Body, 1, iClose)
+                If iClose = rtnReturn.Body.Length - 1 Then rtnReturn.Body = rtnReturn.Body.Substring(1, iClose - 1)
+            End If
+        Else
+            Dim iAs As Integer = FindTopLevel(sRest, "AS", 0)
+            If iAs < 0 Then Return Nothing
+            mtcBody = Regex.Match(sRest.Substring(0, iAs), "^\s*\(?(.*?)\)?\s*(?:WITH\s+\w+\s*)?$", RX_OPT Or RegexOptions.Singleline)
+            rtnReturn.Body = sRest.Substring(iAs + 2)
+        End If
+        rtnReturn.Body = Unmask(rtnReturn.Body, mskSQL)
+        For Each sDeclaration As String In SplitList(mtcBody.Groups(1).Value)
+            Dim mtcParameter As Match = Regex.Match(sDeclaration, "^\s*(@\w+)[^=]*?(?:=\s*(.*?))?\s*(\bOUT(?:PUT)?\b)?\s*(?:READONLY\s*)?$", RX_OPT Or RegexOptions.Singleline)
+            If Not mtcParameter.Success Then Continue For
+            rtnReturn.Parameters.Add(mtcParameter.Groups(1).Value)
+            rtnReturn.Defaults.Add(If(mtcParameter.Groups(2).Value.Trim() <> "", Unmask(mtcParameter.Groups(2).Value, mskSQL), Nothing))
+            rtnReturn.Outputs.Add(mtcParameter.Groups(3).Success)
         Next
-        Return fncReturn
+        Return rtnReturn
+    End Function
+
+    ''' <summary>The items of a comma list at paren depth 0 (empty items left out).</summary>
+    Friend Function SplitList(ByVal sText As String) As List(Of String)
+        Dim lstItems As New List(Of String)
+        Dim iStart As Integer = 0
+        Dim iComma As Integer
+        Do
+            iComma = FindTopLevel(sText, ",", iStart)
+            Dim sItem As String = If(iComma < 0, sText.Substring(iStart), sText.Substring(iStart, iComma - iStart))
+            If sItem.Trim() <> "" Then lstItems.Add(sItem)
+            iStart = iComma + 1
+        Loop While iComma >= 0
+        Return lstItems
+    End Function
+
+    ''' <summary>A function's body in mskSQL's marks, each parameter replaced by its argument (NULL when none is given).</summary>
+    Private Function BodyWithArguments(ByVal rtnCalled As Routine, ByVal lstArgs As List(Of String), ByVal mskSQL As MaskedSql) As String
+        ' The body's own literals and names join the statement's marks.
+        Dim mskBody As MaskedSql = Mask(rtnCalled.Body)
+        Dim sBody As String = Regex.Replace(mskBody.Text, "([\x01\x02])(\d+)[\x01\x02]",
+                                            Function(m)
+                                                Dim sbMark As New StringBuilder
+                                                AppendMark(mskSQL, sbMark, m.Groups(1).Value(0), mskBody.Literals(CInt(m.Groups(2).Value)))
+                                                Return sbMark.ToString()
+                                            End Function)
+        Return Regex.Replace(sBody, "@\w+",
+                             Function(m)
+                                 Dim iParameter As Integer = rtnCalled.Parameters.FindIndex(Function(sParameter) sParameter.Equals(m.Value, StringComparison.OrdinalIgnoreCase))
+                                 If iParameter < 0 Then Return m.Value
+                                 Return "(" & If(iParameter < lstArgs.Count AndAlso lstArgs(iParameter).Trim() <> "", lstArgs(iParameter), "NULL") & ")"
+                             End Function)
     End Function
 
     ''' <summary>
-    ''' Puts each call of a schema's scalar function in a masked statement in place of its
-    ''' expression, its parameters standing for the call's arguments: SQLite has no such functions.
+    ''' Puts each call of a schema's function in a masked statement in place of its body, its
+    ''' parameters standing for the call's arguments (SQLite has no such functions): a scalar
+    ''' function's expression; a table function's SELECT as a table of the FROM. SQLite joins no
+    ''' table that reads the row before it, so a CROSS / OUTER APPLY joins the function's rows for
+    ''' that row as a JSON array through json_each, and each alias.column reads its value there
+    ''' (dicColumnNames gets each such expression, masked, with the column's name); fnColumns gives
+    ''' the function's column names.
     ''' </summary>
-    Friend Function InlineFunctions(ByVal sText As String, ByVal mskSQL As MaskedSql, ByVal dicFunctions As Dictionary(Of String, ScalarFunction)) As String
+    Friend Function InlineFunctions(ByVal sText As String, ByVal mskSQL As MaskedSql, ByVal dicFunctions As Dictionary(Of String, Routine), ByVal fnColumns As Func(Of Routine, List(Of String)),
+                                    ByVal dicColumnNames As Dictionary(Of String, String)) As String
         If dicFunctions Is Nothing OrElse dicFunctions.Count = 0 Then Return sText
         Dim rgxCall As New Regex("(?<![\w@#$.])(?:dbo\s*\.\s*)?(\x02\d+\x02|[A-Za-z_]\w*)\s*\(", RX_OPT)
         For iPass As Integer = 1 To 100
             ' The last call first, so calls in its arguments are put in place before it.
             Dim mtcCall As Match = Nothing
-            Dim fncCalled As ScalarFunction = Nothing
+            Dim rtnCalled As Routine = Nothing
             For Each mtcTry As Match In rgxCall.Matches(sText)
-                Dim fncTry As ScalarFunction = Nothing
-                If dicFunctions.TryGetValue(Unmask(mtcTry.Groups(1).Value, mskSQL).Trim("["c, "]"c, """"c), fncTry) Then mtcCall = mtcTry : fncCalled = fncTry
+                Dim rtnTry As Routine = Nothing
+                If dicFunctions.TryGetValue(PlainName(mtcTry.Groups(1).Value, mskSQL), rtnTry) AndAlso rtnTry.Kind <> RoutineKind.Procedure Then mtcCall = mtcTry : rtnCalled = rtnTry
             Next
             If mtcCall Is Nothing Then Exit For
             Dim iClose As Integer
             Dim lstArgs As List(Of String) = SplitArguments(sText, mtcCall.Index + mtcCall.Length, iClose)
             If iClose < 0 Then Exit For
-            ' The expression's own literals and names join the statement's marks.
-            Dim mskBody As MaskedSql = Mask(fncCalled.Body)
-            Dim sBody As String = Regex.Replace(mskBody.Text, "([\x01\x02])(\d+)[\x01\x02]",
-                                                Function(m)
-                                                    Dim sbMark As New StringBuilder
-                                                    AppendMark(mskSQL, sbMark, m.Groups(1).Value(0), mskBody.Literals(CInt(m.Groups(2).Value)))
-                                                    Return sbMark.ToString()
-                                                End Function)
-            sBody = Regex.Replace(sBody, "@\w+",
-                                 Function(m)
-                                     Dim iParameter As Integer = fncCalled.Parameters.FindIndex(Function(sParameter) sParameter.Equals(m.Value, StringComparison.OrdinalIgnoreCase))
-                                     If iParameter < 0 Then Return m.Value
-                                     Return "(" & If(iParameter < lstArgs.Count, lstArgs(iParameter), "NULL") & ")"
-                                 End Function)
-            sText = sText.Substring(0, mtcCall.Index) & "(" & sBody & ")" & sText.Substring(iClose + 1)
+            Dim sBody As String = "(" & BodyWithArguments(rtnCalled, lstArgs, mskSQL) & ")"
+            Dim sBefore As String = sText.Substring(0, mtcCall.Index)
+            Dim sAfter As String = sText.Substring(iClose + 1)
+            Dim mtcApply As Match = Regex.Match(sBefore, "\b(CROSS|OUTER)\s+APPLY\s*$", RX_OPT)
+            Dim mtcAlias As Match = Regex.Match(sAfter, "^\s*(?:AS\s+)?(\x02\d+\x02|[A-Za-z_]\w*)", RX_OPT)
+            If rtnCalled.Kind = RoutineKind.Table AndAlso mtcApply.Success AndAlso mtcAlias.Success Then
+                Dim lstColumns As List(Of String) = fnColumns(rtnCalled)
+                Dim sAlias As String = mtcAlias.Groups(1).Value
+                Dim bOuter As Boolean = mtcApply.Groups(1).Value.Equals("OUTER", StringComparison.OrdinalIgnoreCase)
+                sText = sBefore.Substring(0, mtcApply.Index) & If(bOuter, " LEFT", "") & " JOIN json_each((SELECT json_group_array(json_array(" &
+                        String.Join(", ", lstColumns.Select(Function(sColumn) "[" & sColumn & "]")) & ")) FROM " & sBody & " AS StandIn_Rows)) AS " & sAlias &
+                        If(bOuter, " ON 1 ", " ") & sAfter.Substring(mtcAlias.Length)
+                sText = Regex.Replace(sText, "(?<![\w@#$.])(\x02\d+\x02|[A-Za-z_]\w*)\s*\.\s*(\x02\d+\x02|[A-Za-z_]\w*)",
+                                      Function(m)
+                                          If Not PlainName(m.Groups(1).Value, mskSQL).Equals(PlainName(sAlias, mskSQL), StringComparison.OrdinalIgnoreCase) Then Return m.Value
+                                          Dim iColumn As Integer = lstColumns.FindIndex(Function(sColumn) sColumn.Equals(PlainName(m.Groups(2).Value, mskSQL), StringComparison.OrdinalIgnoreCase))
+                                          If iColumn < 0 Then Return m.Value
+                                          Dim sExpression As String = "json_extract(" & m.Groups(1).Value & ".value, '$[" & iColumn & "]')"
+                                          dicColumnNames(sExpression) = lstColumns(iColumn)
+                                          Return " " & sExpression & " "
+                                      End Function)
+            Else
+                sText = sBefore & sBody & sAfter
+            End If
         Next
         Return sText
+    End Function
+
+    ''' <summary>A name as written in a masked statement (plain, or a [bracketed] mark), without brackets.</summary>
+    Friend Function PlainName(ByVal sToken As String, ByVal mskSQL As MaskedSql) As String
+        Return Unmask(sToken, mskSQL).Trim().Trim("["c, "]"c, """"c)
     End Function
 
 #End Region
@@ -318,9 +411,11 @@ Friend Module SqlRewrites
 #Region "Rewrites of one statement"
 
     ''' <summary>Rewrites one masked statement from T-SQL / Access SQL to SQLite.</summary>
-    Friend Function RewriteStatement(ByVal sText As String) As String
+    Friend Function RewriteStatement(ByVal sText As String, ByVal mskSQL As MaskedSql) As String
         ' dbo. prefix (the bracketed [dbo]. went in Mask).
         sText = Regex.Replace(sText, "\bdbo\s*\.\s*", "", RX_OPT)
+        ' A number written straight before a word (433and): SQL Server reads them apart, SQLite does not.
+        sText = Regex.Replace(sText, "(?<![\w@#$.\x01\x02])(\d+(?:\.\d+)?)(?![eE][+-]?\d)(?=[A-Za-z_])", "$1 ")
         ' information_schema.columns: the tables' columns as SQL Server lists them (type name, length of n/var/char).
         sText = Regex.Replace(sText, "\binformation_schema\s*\.\s*columns\b",
                               "(SELECT [M].[name] COLLATE NOCASE AS table_name, [C].[name] COLLATE NOCASE AS column_name, " &
@@ -345,8 +440,8 @@ Friend Module SqlRewrites
         ' RIGHT( is a join word in SQLite.
         sText = Regex.Replace(sText, "\bRIGHT\s*\((?!\s*SELECT\b)", "T_RIGHT(", RX_OPT)
         ' UPDATE t SET .. FROM t INNER JOIN .. and DELETE t FROM t JOIN ..: SQLite's own forms.
-        sText = RewriteUpdateFrom(sText)
-        sText = RewriteDeleteFrom(sText)
+        sText = RewriteUpdateFrom(sText, mskSQL)
+        sText = RewriteDeleteFrom(sText, mskSQL)
         ' DELETE [Table] WHERE .. : SQLite needs FROM.
         sText = Regex.Replace(sText, "^\s*DELETE\s+(?!FROM\b)", "DELETE FROM ", RX_OPT)
         ' Transaction words.
@@ -528,7 +623,7 @@ Friend Module SqlRewrites
     ''' UPDATE t SET t.a = .. FROM t INNER JOIN x ON c WHERE w becomes UPDATE t SET a = .. FROM x
     ''' WHERE (c) AND (w): SQLite names the target once and lets no ON refer to it. Inner joins only.
     ''' </summary>
-    Private Function RewriteUpdateFrom(ByVal sText As String) As String
+    Private Function RewriteUpdateFrom(ByVal sText As String, ByVal mskSQL As MaskedSql) As String
         Dim mtcUpdate As Match = Regex.Match(sText, "^\s*UPDATE\s+(\S+)\s+SET\b", RX_OPT)
         If Not mtcUpdate.Success Then Return sText
         Dim iFrom As Integer = FindTopLevel(sText, "FROM", mtcUpdate.Length)
@@ -547,14 +642,14 @@ Friend Module SqlRewrites
         If lstSources.Count > 1 AndAlso lstSources.Skip(1).All(Function(typJoin) typJoin.JoinWord.StartsWith("LEFT")) Then
             Dim sFirstName As String = "", sFirstAlias As String = ""
             SourceNames(lstSources(0).Source, sFirstName, sFirstAlias)
-            If Not sFirstAlias.Equals(sTarget, StringComparison.OrdinalIgnoreCase) Then Return sText
+            If Not PlainName(sFirstAlias, mskSQL).Equals(PlainName(sTarget, mskSQL), StringComparison.OrdinalIgnoreCase) Then Return sText
             Return RewriteUpdateLeftJoin(sFirstName, sFirstAlias, sSets, lstSources, If(iWhere < 0, "", sText.Substring(iWhere)))
         End If
         For Each typSource As TableSource In lstSources
             If typSource.JoinWord <> "" AndAlso typSource.JoinWord <> "JOIN" AndAlso typSource.JoinWord <> "INNER JOIN" Then Return sText
             Dim sName As String = "", sAlias As String = ""
             SourceNames(typSource.Source, sName, sAlias)
-            If Not bFound AndAlso sAlias.Equals(sTarget, StringComparison.OrdinalIgnoreCase) Then
+            If Not bFound AndAlso PlainName(sAlias, mskSQL).Equals(PlainName(sTarget, mskSQL), StringComparison.OrdinalIgnoreCase) Then
                 bFound = True
                 sTable = sName
                 sTargetAlias = sAlias
@@ -605,7 +700,7 @@ Friend Module SqlRewrites
     End Function
 
     ''' <summary>DELETE t FROM t JOIN .. WHERE w becomes DELETE FROM t WHERE rowid IN (SELECT t.rowid FROM t JOIN .. WHERE w).</summary>
-    Private Function RewriteDeleteFrom(ByVal sText As String) As String
+    Private Function RewriteDeleteFrom(ByVal sText As String, ByVal mskSQL As MaskedSql) As String
         Dim mtcDelete As Match = Regex.Match(sText, "^\s*DELETE\s+(?!FROM\b)(\S+)\s+FROM\b", RX_OPT)
         If Not mtcDelete.Success Then Return sText
         Dim sTarget As String = mtcDelete.Groups(1).Value
@@ -615,7 +710,7 @@ Friend Module SqlRewrites
         For Each typSource As TableSource In SplitSources(If(iWhere < 0, sRest, sRest.Substring(0, iWhere)))
             Dim sName As String = "", sAlias As String = ""
             SourceNames(typSource.Source, sName, sAlias)
-            If sAlias.Equals(sTarget, StringComparison.OrdinalIgnoreCase) Then sTable = sName
+            If PlainName(sAlias, mskSQL).Equals(PlainName(sTarget, mskSQL), StringComparison.OrdinalIgnoreCase) Then sTable = sName
         Next
         Return "DELETE FROM " & sTable & " WHERE rowid IN (SELECT " & sTarget & ".rowid FROM " & sRest & ")"
     End Function

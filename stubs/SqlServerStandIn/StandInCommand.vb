@@ -1,9 +1,10 @@
 ' Stand-in for SQL Server and the MS Access engine on SQLite (Mono.Data.Sqlite): not a database server.
 ' A command runs a T-SQL batch: it splits it into statements (SqlRewrites), keeps DECLAREd
 ' variables, follows IF [NOT] EXISTS .. ELSE and BEGIN .. END, and hands each statement, rewritten,
-' to SQLite. Result sets come back as DataTables through a DataTableReader. A CREATE FUNCTION batch
-' keeps its scalar function in the database, to be put in place of its calls; a CREATE TABLE gets
-' triggers that store its bit columns as SQL Server does.
+' to SQLite. Result sets come back as DataTables through a DataTableReader. A CREATE FUNCTION or
+' CREATE PROCEDURE batch keeps its text in the database: a function is put in place of its calls,
+' a procedure's statements run on EXEC with its arguments bound. A CREATE TABLE gets triggers
+' that store its bit columns as SQL Server does.
 Imports System.Text.RegularExpressions
 
 Public Class StandInCommand
@@ -99,8 +100,10 @@ Public Class StandInCommand
         Public Units As List(Of String)
         Public Position As Integer
         Public ReadOnly Variables As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
-        Public ReadOnly Result As New BatchResult
+        Public Result As New BatchResult
         Public IsSingle As Boolean
+        ''' <summary>False in a procedure's body: only its own parameters and variables are bound there.</summary>
+        Public UsesCommandParameters As Boolean = True
     End Class
 
     ''' <summary>Runs the batch; any failure leaves as a DbException.</summary>
@@ -113,10 +116,10 @@ Public Class StandInCommand
             If CommandType = CommandType.StoredProcedure Then sText = "EXEC " & sText
             Dim typState As New BatchState
             typState.Masked = SqlRewrites.Mask(sText)
-            Dim sFunction As String = ""
-            Dim fncCreated As SqlRewrites.ScalarFunction = SqlRewrites.ParseCreateFunction(typState.Masked, sFunction)
-            If fncCreated IsNot Nothing Then
-                CreateFunction(sFunction, fncCreated)
+            Dim sRoutine As String = ""
+            Dim rtnCreated As SqlRewrites.Routine = SqlRewrites.ParseCreateRoutine(typState.Masked, sRoutine)
+            If rtnCreated IsNot Nothing Then
+                CreateRoutine(sRoutine, rtnCreated)
                 Return typState.Result
             End If
             typState.Units = SqlRewrites.SplitStatements(typState.Masked.Text)
@@ -167,8 +170,10 @@ Public Class StandInCommand
                 ' SET NOCOUNT, IDENTITY_INSERT, ANSI_.. and other options mean nothing here.
                 If mtcSet.Success Then typState.Variables(mtcSet.Groups(1).Value) = Evaluate(typState, mtcSet.Groups(2).Value)
             Case "EXEC", "EXECUTE"
-                If bExecute Then Throw New StandInException("Stored procedures do not exist in the SQL Server stand-in: " & SqlRewrites.Unmask(sUnit, typState.Masked))
-            Case "PRINT", "ELSE", "END", "RETURN"
+                If bExecute Then RunProcedure(typState, sUnit)
+            Case "RETURN"
+                If bExecute Then typState.Position = typState.Units.Count
+            Case "PRINT", "ELSE", "END"
             Case Else
                 If Not bExecute Then Exit Select
                 Dim mtcAssign As Match = Regex.Match(sUnit, "^SELECT\s+(@\w+)\s*=\s*(.*)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
@@ -182,19 +187,78 @@ Public Class StandInCommand
         End Select
     End Sub
 
-    ''' <summary>Keeps a scalar function of the schema in the database (StandIn_Function) and in the connection.</summary>
-    Private Sub CreateFunction(ByVal sName As String, ByVal fncCreated As SqlRewrites.ScalarFunction)
-        Using cmdSqlite As New SqliteCommand("CREATE TABLE IF NOT EXISTS [StandIn_Function] ([Name] TEXT PRIMARY KEY COLLATE NOCASE, [Parameters] TEXT, [Body] TEXT); " &
-                                             "INSERT OR REPLACE INTO [StandIn_Function] ([Name], [Parameters], [Body]) VALUES (@Name, @Parameters, @Body)", _conConnection.InnerConnection)
+    ''' <summary>Keeps a function or procedure of the schema, as written, in the database (StandIn_Routine) and in the connection.</summary>
+    Private Sub CreateRoutine(ByVal sName As String, ByVal rtnCreated As SqlRewrites.Routine)
+        Using cmdSqlite As New SqliteCommand("CREATE TABLE IF NOT EXISTS [StandIn_Routine] ([Name] TEXT PRIMARY KEY COLLATE NOCASE, [Definition] TEXT); " &
+                                             "INSERT OR REPLACE INTO [StandIn_Routine] ([Name], [Definition]) VALUES (@Name, @Definition)", _conConnection.InnerConnection)
             Dim trnCurrent As StandInTransaction = If(_trnTransaction, _conConnection.CurrentTransaction)
             If trnCurrent IsNot Nothing AndAlso trnCurrent.InnerTransaction IsNot Nothing Then cmdSqlite.Transaction = trnCurrent.InnerTransaction
             cmdSqlite.Parameters.Add(New SqliteParameter("@Name", sName))
-            cmdSqlite.Parameters.Add(New SqliteParameter("@Parameters", String.Join(",", fncCreated.Parameters)))
-            cmdSqlite.Parameters.Add(New SqliteParameter("@Body", fncCreated.Body))
+            cmdSqlite.Parameters.Add(New SqliteParameter("@Definition", _sCommandText))
             cmdSqlite.ExecuteNonQuery()
         End Using
-        _conConnection.Functions(sName) = fncCreated
+        _conConnection.Functions(sName) = rtnCreated
     End Sub
+
+    ''' <summary>
+    ''' EXEC name [@parameter =] value [OUTPUT], ..: runs the procedure's statements with its
+    ''' parameters bound (by position or by name; a parameter not given takes its default, else
+    ''' NULL); its result sets join the batch's. An OUTPUT argument (a variable, or a parameter of
+    ''' this command) gets the parameter's last value.
+    ''' </summary>
+    Private Sub RunProcedure(ByVal typState As BatchState, ByVal sUnit As String)
+        Dim mtcExec As Match = Regex.Match(sUnit, "^EXEC(?:UTE)?\s+(?:(@\w+)\s*=\s*)?(?:dbo\s*\.\s*)?(\x02\d+\x02|\w+)(.*)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+        Dim rtnCalled As SqlRewrites.Routine = Nothing
+        If Not mtcExec.Success OrElse Not _conConnection.Functions.TryGetValue(SqlRewrites.PlainName(mtcExec.Groups(2).Value, typState.Masked), rtnCalled) OrElse
+           rtnCalled.Kind <> SqlRewrites.RoutineKind.Procedure Then
+            Throw New StandInException("The database has no such stored procedure: " & SqlRewrites.Unmask(sUnit, typState.Masked))
+        End If
+
+        Dim typBody As New BatchState With {.Result = typState.Result, .UsesCommandParameters = False}
+        Dim dicOutputs As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+        Dim iPosition As Integer = 0
+        For Each sArgument As String In SqlRewrites.SplitList(mtcExec.Groups(3).Value)
+            Dim mtcArgument As Match = Regex.Match(sArgument, "^\s*(?:(@\w+)\s*=\s*)?(.*?)\s*(\bOUT(?:PUT)?\b)?\s*$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+            Dim sParameter As String = If(mtcArgument.Groups(1).Success, mtcArgument.Groups(1).Value, If(iPosition < rtnCalled.Parameters.Count, rtnCalled.Parameters(iPosition), ""))
+            iPosition += 1
+            If sParameter = "" Then Throw New StandInException("Too many arguments for the procedure: " & SqlRewrites.Unmask(sUnit, typState.Masked))
+            typBody.Variables(sParameter) = Evaluate(typState, mtcArgument.Groups(2).Value)
+            If mtcArgument.Groups(3).Success Then dicOutputs(sParameter) = mtcArgument.Groups(2).Value.Trim()
+        Next
+        For i As Integer = 0 To rtnCalled.Parameters.Count - 1
+            If Not typBody.Variables.ContainsKey(rtnCalled.Parameters(i)) Then
+                typBody.Variables(rtnCalled.Parameters(i)) = DBNull.Value
+                If rtnCalled.Defaults(i) IsNot Nothing Then
+                    Dim typDefault As New BatchState With {.UsesCommandParameters = False, .Masked = SqlRewrites.Mask(rtnCalled.Defaults(i))}
+                    typBody.Variables(rtnCalled.Parameters(i)) = Evaluate(typDefault, typDefault.Masked.Text)
+                End If
+            End If
+        Next
+
+        typBody.Masked = SqlRewrites.Mask(rtnCalled.Body)
+        typBody.Units = SqlRewrites.SplitStatements(typBody.Masked.Text)
+        Do While typBody.Position < typBody.Units.Count
+            RunUnit(typBody, True)
+        Loop
+
+        For Each kvpOutput As KeyValuePair(Of String, String) In dicOutputs
+            typState.Variables(kvpOutput.Value) = typBody.Variables(kvpOutput.Key)
+            If _cmdParameters.Parameters.Contains(kvpOutput.Value) Then _cmdParameters.Parameters(kvpOutput.Value).Value = typBody.Variables(kvpOutput.Key)
+        Next
+    End Sub
+
+    ''' <summary>A table function's column names: those of its SELECT run with no rows.</summary>
+    Private Function TableFunctionColumns(ByVal rtnFunction As SqlRewrites.Routine) As List(Of String)
+        If rtnFunction.Columns IsNot Nothing Then Return rtnFunction.Columns
+        Dim typEmpty As New BatchState With {.UsesCommandParameters = False}
+        typEmpty.Masked = SqlRewrites.Mask("SELECT * FROM (" & rtnFunction.Body & ") AS StandIn_Rows WHERE 0 = 1")
+        For Each sParameter As String In rtnFunction.Parameters
+            typEmpty.Variables(sParameter) = DBNull.Value
+        Next
+        Dim dtEmpty As DataTable = RunStatement(typEmpty, typEmpty.Masked.Text, False)
+        rtnFunction.Columns = dtEmpty.Columns.Cast(Of DataColumn).Select(Function(dcColumn) dcColumn.ColumnName).ToList()
+        Return rtnFunction.Columns
+    End Function
 
     Private Function Evaluate(ByVal typState As BatchState, ByVal sExpression As String) As Object
         Dim dtValue As DataTable = RunStatement(typState, "SELECT " & sExpression, False)
@@ -204,8 +268,9 @@ Public Class StandInCommand
 
     ''' <summary>Rewrites and runs one masked statement; its rows are added to the result when bKeep.</summary>
     Private Function RunStatement(ByVal typState As BatchState, ByVal sUnit As String, Optional ByVal bKeep As Boolean = True) As DataTable
-        sUnit = SqlRewrites.InlineFunctions(sUnit, typState.Masked, _conConnection.Functions)
-        Dim sSQL As String = SqlRewrites.Unmask(SqlRewrites.RewriteStatement(sUnit), typState.Masked)
+        Dim dicColumnNames As New Dictionary(Of String, String)
+        sUnit = SqlRewrites.InlineFunctions(sUnit, typState.Masked, _conConnection.Functions, AddressOf TableFunctionColumns, dicColumnNames)
+        Dim sSQL As String = SqlRewrites.Unmask(SqlRewrites.RewriteStatement(sUnit, typState.Masked), typState.Masked)
         Dim dtResult As DataTable = Nothing
 
         Using cmdSqlite As New SqliteCommand(sSQL, _conConnection.InnerConnection)
@@ -213,6 +278,7 @@ Public Class StandInCommand
             If trnCurrent IsNot Nothing AndAlso trnCurrent.InnerTransaction IsNot Nothing Then cmdSqlite.Transaction = trnCurrent.InnerTransaction
             cmdSqlite.CommandTimeout = CommandTimeout
             For Each prmCaller As SqliteParameter In _cmdParameters.Parameters
+                If Not typState.UsesCommandParameters Then Exit For
                 If typState.IsSingle OrElse String.IsNullOrEmpty(prmCaller.ParameterName) OrElse sSQL.IndexOf(prmCaller.ParameterName, StringComparison.OrdinalIgnoreCase) >= 0 Then
                     cmdSqlite.Parameters.Add(CType(CType(prmCaller, ICloneable).Clone(), SqliteParameter))
                 End If
@@ -225,7 +291,7 @@ Public Class StandInCommand
 
             Using rdrResult As SqliteDataReader = cmdSqlite.ExecuteReader()
                 If rdrResult.FieldCount > 0 Then
-                    dtResult = ReadTable(rdrResult)
+                    dtResult = ReadTable(rdrResult, dicColumnNames.ToDictionary(Function(kvp) SqlRewrites.Unmask(kvp.Key, typState.Masked), Function(kvp) kvp.Value, StringComparer.OrdinalIgnoreCase))
                     If bKeep Then typState.Result.Tables.Add(dtResult)
                 ElseIf rdrResult.RecordsAffected > 0 AndAlso Regex.IsMatch(sUnit, "^(INSERT|UPDATE|DELETE)\b", RegexOptions.IgnoreCase) Then
                     typState.Result.RecordsAffected += rdrResult.RecordsAffected
@@ -268,9 +334,10 @@ Public Class StandInCommand
 
     ''' <summary>
     ''' Reads a result set into a DataTable without key constraints; repeated names get 1, 2, ..
-    ''' (as SqlClient's adapters do); a column without declared type takes the type of its values.
+    ''' (as SqlClient's adapters do); a column without declared type takes the type of its values. A
+    ''' column of a table function's row read through an APPLY takes its name from dicColumnNames.
     ''' </summary>
-    Private Shared Function ReadTable(ByVal rdrResult As SqliteDataReader) As DataTable
+    Private Shared Function ReadTable(ByVal rdrResult As SqliteDataReader, ByVal dicColumnNames As Dictionary(Of String, String)) As DataTable
         Dim dtResult As New DataTable("Table")
         Dim lstRows As New List(Of Object())
         Do While rdrResult.Read()
@@ -289,6 +356,7 @@ Public Class StandInCommand
         For iColumn As Integer = 0 To rdrResult.FieldCount - 1
             Dim i As Integer = iColumn
             Dim sName As String = rdrResult.GetName(i)
+            If dicColumnNames.ContainsKey(sName) Then sName = dicColumnNames(sName)
             If sName = "" Then sName = "Column" & (i + 1)
             Dim sUnique As String = sName
             Dim iSuffix As Integer = 0

@@ -4,6 +4,11 @@
 ' one (Provider=..;Data Source=file: that file itself, as SQLite). A file that does not exist yet is
 ' built from the T-SQL script <catalog or file name>.sql (else LANTAVIA.sql for a catalog) in
 ' appSettings "SqlStandInSchemaFolder", default the db folder beside the running program.
+' SQLite lets one connection write at a time. SQL Server lets a second connection read and write
+' rows that another connection's open transaction has not touched, and a program that waits for
+' its own transaction on the same thread would hang there anyway: so while a connection holds a
+' transaction, another connection of the same thread on the same file runs its commands on that
+' connection's SQLite connection (its own transaction as a savepoint within), instead of waiting.
 Imports System.Configuration
 Imports System.IO
 
@@ -16,21 +21,37 @@ Public Class StandInConnection
     Private _bAccessFile As Boolean = False
     Private _conInner As SqliteConnection
     Private _eState As ConnectionState = ConnectionState.Closed
+    Private _sOpenFile As String = ""
+    Private _iTransactionThread As Integer
+
+    ''' <summary>The open connections that hold a transaction of their own.</summary>
+    Private Shared ReadOnly _lstTransactionHolders As New List(Of StandInConnection)
 
     Shared Sub New()
         StandInFunctions.Register()
     End Sub
 
+    ''' <summary>
+    ''' The SQLite connection commands run on: this connection's own, or, while another connection
+    ''' of this thread holds a transaction on the same file, that one's.
+    ''' </summary>
     Friend ReadOnly Property InnerConnection As SqliteConnection
         Get
+            If CurrentTransaction IsNot Nothing Then Return CurrentTransaction.InnerConnection
+            SyncLock _lstTransactionHolders
+                For Each conHolder As StandInConnection In _lstTransactionHolders
+                    If conHolder IsNot Me AndAlso conHolder._iTransactionThread = Threading.Thread.CurrentThread.ManagedThreadId AndAlso
+                       String.Equals(conHolder._sOpenFile, _sOpenFile, StringComparison.Ordinal) Then Return conHolder._conInner
+                Next
+            End SyncLock
             Return _conInner
         End Get
     End Property
 
     Friend Property CurrentTransaction As StandInTransaction
 
-    ''' <summary>The scalar functions the database's schema script created (table StandIn_Function), by name.</summary>
-    Friend ReadOnly Property Functions As New Dictionary(Of String, SqlRewrites.ScalarFunction)(StringComparer.OrdinalIgnoreCase)
+    ''' <summary>The functions and procedures the database's schema script created (table StandIn_Routine), by name.</summary>
+    Friend ReadOnly Property Functions As New Dictionary(Of String, SqlRewrites.Routine)(StringComparer.OrdinalIgnoreCase)
 
     Public Overrides Property ConnectionString As String
         Get
@@ -104,6 +125,7 @@ Public Class StandInConnection
             ' Write-ahead log: readers on other connections are not blocked by a writer (as SQL Server's row locks mostly allow).
             _conInner = New SqliteConnection("Data Source=" & sFile & ";Version=3;Journal Mode=WAL;")
             _conInner.Open()
+            _sOpenFile = sFile
             _eState = ConnectionState.Open
             LoadFunctions()
         Catch ex As DbException
@@ -115,14 +137,14 @@ Public Class StandInConnection
 
     Private Sub LoadFunctions()
         Functions.Clear()
-        Using cmdRead As New SqliteCommand("SELECT COUNT(*) FROM sqlite_master WHERE [name] = 'StandIn_Function'", _conInner)
+        Using cmdRead As New SqliteCommand("SELECT COUNT(*) FROM sqlite_master WHERE [name] = 'StandIn_Routine'", _conInner)
             If Convert.ToInt64(cmdRead.ExecuteScalar()) = 0 Then Exit Sub
-            cmdRead.CommandText = "SELECT [Name], [Parameters], [Body] FROM [StandIn_Function]"
-            Using rdrFunctions As SqliteDataReader = cmdRead.ExecuteReader()
-                Do While rdrFunctions.Read()
-                    Dim fncRead As New SqlRewrites.ScalarFunction With {.Body = rdrFunctions.GetString(2)}
-                    fncRead.Parameters.AddRange(rdrFunctions.GetString(1).Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries))
-                    Functions(rdrFunctions.GetString(0)) = fncRead
+            cmdRead.CommandText = "SELECT [Name], [Definition] FROM [StandIn_Routine]"
+            Using rdrRoutines As SqliteDataReader = cmdRead.ExecuteReader()
+                Do While rdrRoutines.Read()
+                    Dim sName As String = ""
+                    Dim rtnRead As SqlRewrites.Routine = SqlRewrites.ParseCreateRoutine(SqlRewrites.Mask(rdrRoutines.GetString(1)), sName)
+                    If rtnRead IsNot Nothing Then Functions(rdrRoutines.GetString(0)) = rtnRead
                 Loop
             End Using
         End Using
@@ -130,6 +152,7 @@ Public Class StandInConnection
 
     Public Overrides Sub Close()
         If CurrentTransaction IsNot Nothing Then CurrentTransaction.Rollback()
+        EndTransaction()
         If _conInner IsNot Nothing Then _conInner.Dispose()
         _conInner = Nothing
         _eState = ConnectionState.Closed
@@ -146,9 +169,25 @@ Public Class StandInConnection
     Protected Overrides Function BeginDbTransaction(isolationLevel As IsolationLevel) As DbTransaction
         If _eState <> ConnectionState.Open Then Throw New StandInException("The connection is not open.")
         If CurrentTransaction IsNot Nothing Then Throw New StandInException("A transaction is already running on this connection.")
-        CurrentTransaction = New StandInTransaction(Me, _conInner.BeginTransaction(), isolationLevel)
+        Dim conRun As SqliteConnection = InnerConnection
+        If conRun Is _conInner Then
+            CurrentTransaction = New StandInTransaction(Me, _conInner, _conInner.BeginTransaction(), isolationLevel)
+            _iTransactionThread = Threading.Thread.CurrentThread.ManagedThreadId
+            SyncLock _lstTransactionHolders
+                _lstTransactionHolders.Add(Me)
+            End SyncLock
+        Else
+            CurrentTransaction = New StandInTransaction(Me, conRun, Nothing, isolationLevel)
+        End If
         Return CurrentTransaction
     End Function
+
+    ''' <summary>Called when this connection's transaction ends: other connections no longer run on it.</summary>
+    Friend Sub EndTransaction()
+        SyncLock _lstTransactionHolders
+            _lstTransactionHolders.Remove(Me)
+        End SyncLock
+    End Sub
 
     Protected Overrides Function CreateDbCommand() As DbCommand
         Return New StandInCommand("", Me)

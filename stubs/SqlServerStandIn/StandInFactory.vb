@@ -34,18 +34,40 @@ Public Class StandInTransaction
     Inherits DbTransaction
 
     Private ReadOnly _conConnection As StandInConnection
+    Private ReadOnly _conInner As SqliteConnection
     Private ReadOnly _eIsolationLevel As IsolationLevel
     Private _trnInner As SqliteTransaction
+    Private _bOpen As Boolean = True
+    ''' <summary>The savepoint that stands for this transaction inside another connection's (none for a transaction of its own).</summary>
+    Private ReadOnly _sSavepoint As String = ""
 
-    Friend Sub New(ByVal conConnection As StandInConnection, ByVal trnInner As SqliteTransaction, ByVal eIsolationLevel As IsolationLevel)
+    ''' <summary>A transaction of its own (trnInner), or, when trnInner is Nothing, a savepoint on conInner, another connection's.</summary>
+    Friend Sub New(ByVal conConnection As StandInConnection, ByVal conInner As SqliteConnection, ByVal trnInner As SqliteTransaction, ByVal eIsolationLevel As IsolationLevel)
         _conConnection = conConnection
+        _conInner = conInner
         _trnInner = trnInner
         _eIsolationLevel = eIsolationLevel
+        If trnInner Is Nothing Then
+            _sSavepoint = "StandIn_" & Guid.NewGuid().ToString("N")
+            RunSavepoint("SAVEPOINT " & _sSavepoint)
+        End If
+    End Sub
+
+    Private Sub RunSavepoint(ByVal sSQL As String)
+        Using cmdSavepoint As New SqliteCommand(sSQL, _conInner)
+            cmdSavepoint.ExecuteNonQuery()
+        End Using
     End Sub
 
     Friend ReadOnly Property InnerTransaction As SqliteTransaction
         Get
             Return _trnInner
+        End Get
+    End Property
+
+    Friend ReadOnly Property InnerConnection As SqliteConnection
+        Get
+            Return _conInner
         End Get
     End Property
 
@@ -62,25 +84,27 @@ Public Class StandInTransaction
     End Property
 
     Public Overrides Sub Commit()
-        If _trnInner Is Nothing Then Throw New StandInException("The transaction has already been committed or rolled back.")
-        _trnInner.Commit()
+        If Not _bOpen Then Throw New StandInException("The transaction has already been committed or rolled back.")
+        If _trnInner IsNot Nothing Then _trnInner.Commit() Else RunSavepoint("RELEASE " & _sSavepoint)
         Finish()
     End Sub
 
     Public Overrides Sub Rollback()
-        If _trnInner Is Nothing Then Throw New StandInException("The transaction has already been committed or rolled back.")
-        _trnInner.Rollback()
+        If Not _bOpen Then Throw New StandInException("The transaction has already been committed or rolled back.")
+        If _trnInner IsNot Nothing Then _trnInner.Rollback() Else RunSavepoint("ROLLBACK TO " & _sSavepoint & "; RELEASE " & _sSavepoint)
         Finish()
     End Sub
 
     Private Sub Finish()
-        _trnInner.Dispose()
+        _bOpen = False
+        If _trnInner IsNot Nothing Then _trnInner.Dispose()
         _trnInner = Nothing
         If _conConnection.CurrentTransaction Is Me Then _conConnection.CurrentTransaction = Nothing
+        If _sSavepoint = "" Then _conConnection.EndTransaction()
     End Sub
 
     Protected Overrides Sub Dispose(disposing As Boolean)
-        If disposing AndAlso _trnInner IsNot Nothing Then Rollback()
+        If disposing AndAlso _bOpen Then Rollback()
         MyBase.Dispose(disposing)
     End Sub
 
