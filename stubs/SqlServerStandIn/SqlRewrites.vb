@@ -353,12 +353,10 @@ Friend Module SqlRewrites
     ''' parameters standing for the call's arguments (SQLite has no such functions): a scalar
     ''' function's expression; a table function's SELECT as a table of the FROM. SQLite joins no
     ''' table that reads the row before it, so a CROSS / OUTER APPLY joins the function's rows for
-    ''' that row as a JSON array through json_each, and each alias.column reads its value there
-    ''' (dicColumnNames gets each such expression, masked, with the column's name); fnColumns gives
-    ''' the function's column names.
+    ''' that row as a JSON array through json_each, and each of its columns is read there (a
+    ''' select-list item keeps the column's name); fnColumns gives the function's column names.
     ''' </summary>
-    Friend Function InlineFunctions(ByVal sText As String, ByVal mskSQL As MaskedSql, ByVal dicFunctions As Dictionary(Of String, Routine), ByVal fnColumns As Func(Of Routine, List(Of String)),
-                                    ByVal dicColumnNames As Dictionary(Of String, String)) As String
+    Friend Function InlineFunctions(ByVal sText As String, ByVal mskSQL As MaskedSql, ByVal dicFunctions As Dictionary(Of String, Routine), ByVal fnColumns As Func(Of Routine, List(Of String))) As String
         If dicFunctions Is Nothing OrElse dicFunctions.Count = 0 Then Return sText
         Dim rgxCall As New Regex("(?<![\w@#$.])(?:dbo\s*\.\s*)?(\x02\d+\x02|[A-Za-z_]\w*)\s*\(", RX_OPT)
         For iPass As Integer = 1 To 100
@@ -382,18 +380,43 @@ Friend Module SqlRewrites
                 Dim lstColumns As List(Of String) = fnColumns(rtnCalled)
                 Dim sAlias As String = mtcAlias.Groups(1).Value
                 Dim bOuter As Boolean = mtcApply.Groups(1).Value.Equals("OUTER", StringComparison.OrdinalIgnoreCase)
-                sText = sBefore.Substring(0, mtcApply.Index) & If(bOuter, " LEFT", "") & " JOIN json_each((SELECT json_group_array(json_array(" &
-                        String.Join(", ", lstColumns.Select(Function(sColumn) "[" & sColumn & "]")) & ")) FROM " & sBody & " AS StandIn_Rows)) AS " & sAlias &
-                        If(bOuter, " ON 1 ", " ") & sAfter.Substring(mtcAlias.Length)
-                sText = Regex.Replace(sText, "(?<![\w@#$.])(\x02\d+\x02|[A-Za-z_]\w*)\s*\.\s*(\x02\d+\x02|[A-Za-z_]\w*)",
-                                      Function(m)
-                                          If Not PlainName(m.Groups(1).Value, mskSQL).Equals(PlainName(sAlias, mskSQL), StringComparison.OrdinalIgnoreCase) Then Return m.Value
-                                          Dim iColumn As Integer = lstColumns.FindIndex(Function(sColumn) sColumn.Equals(PlainName(m.Groups(2).Value, mskSQL), StringComparison.OrdinalIgnoreCase))
-                                          If iColumn < 0 Then Return m.Value
-                                          Dim sExpression As String = "json_extract(" & m.Groups(1).Value & ".value, '$[" & iColumn & "]')"
-                                          dicColumnNames(sExpression) = lstColumns(iColumn)
-                                          Return " " & sExpression & " "
-                                      End Function)
+                Dim sSource As String = If(bOuter, " LEFT", "") & " JOIN json_each((SELECT json_group_array(json_array(" &
+                                        String.Join(", ", lstColumns.Select(Function(sColumn) "[" & sColumn & "]")) & ")) FROM " & sBody & " AS StandIn_Rows)) AS " & sAlias & If(bOuter, " ON 1 ", " ")
+                ' A mark holds its place while the names around it are rewritten.
+                sText = sBefore.Substring(0, mtcApply.Index) & ChrW(3) & sAfter.Substring(mtcAlias.Length)
+                ' alias.column anywhere; a column named alone within the brackets that hold the APPLY (SQL Server finds it there).
+                Dim iScopeStart As Integer = sText.IndexOf(ChrW(3))
+                Dim iDepth As Integer = 0
+                Do While iScopeStart > 0 AndAlso Not (sText(iScopeStart - 1) = "("c AndAlso iDepth = 0)
+                    iScopeStart -= 1
+                    If sText(iScopeStart) = ")"c Then iDepth += 1 Else If sText(iScopeStart) = "("c Then iDepth -= 1
+                Loop
+                Dim iScopeEnd As Integer
+                SplitArguments(sText, iScopeStart, iScopeEnd)
+                If iScopeEnd < 0 Then iScopeEnd = sText.Length
+                Dim rgxColumn As New Regex("(?<![\w@#$.])(?:(\x02\d+\x02|[A-Za-z_]\w*)\s*\.\s*)?(?<!\bAS\s+)(\x02\d+\x02|[A-Za-z_]\w*)(?!\s*[.(])", RX_OPT)
+                Dim fnColumn = Function(m As Match) As Integer
+                                   If m.Groups(1).Success AndAlso Not PlainName(m.Groups(1).Value, mskSQL).Equals(PlainName(sAlias, mskSQL), StringComparison.OrdinalIgnoreCase) Then Return -1
+                                   Return lstColumns.FindIndex(Function(sColumn) sColumn.Equals(PlainName(m.Groups(2).Value, mskSQL), StringComparison.OrdinalIgnoreCase))
+                               End Function
+                Dim sScope As String = sText.Substring(iScopeStart, iScopeEnd - iScopeStart)
+                ' A select-list item that is such a column alone keeps its name.
+                Dim iSelect As Integer = FindTopLevel(sScope, "SELECT", 0)
+                Dim iFrom As Integer = If(iSelect < 0, -1, FindTopLevel(sScope, "FROM", iSelect))
+                If iFrom > 0 Then
+                    Dim lstItems As List(Of String) = SplitList(sScope.Substring(iSelect + 6, iFrom - iSelect - 6))
+                    For i As Integer = 0 To lstItems.Count - 1
+                        Dim mtcItem As Match = rgxColumn.Match(lstItems(i))
+                        If mtcItem.Success AndAlso mtcItem.Value.Trim() = lstItems(i).Trim() AndAlso fnColumn(mtcItem) >= 0 Then
+                            Dim sbName As New StringBuilder
+                            AppendMark(mskSQL, sbName, IDENT_MARK, "[" & lstColumns(fnColumn(mtcItem)) & "]")
+                            lstItems(i) &= " AS " & sbName.ToString()
+                        End If
+                    Next
+                    sScope = sScope.Substring(0, iSelect + 6) & " " & String.Join(",", lstItems) & " " & sScope.Substring(iFrom)
+                End If
+                sScope = rgxColumn.Replace(sScope, Function(m) If(fnColumn(m) < 0, m.Value, " json_extract(" & sAlias & ".value, '$[" & fnColumn(m) & "]') "))
+                sText = (sText.Substring(0, iScopeStart) & sScope & sText.Substring(iScopeEnd)).Replace(ChrW(3), sSource)
             Else
                 sText = sBefore & sBody & sAfter
             End If

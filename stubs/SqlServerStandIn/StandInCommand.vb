@@ -268,8 +268,7 @@ Public Class StandInCommand
 
     ''' <summary>Rewrites and runs one masked statement; its rows are added to the result when bKeep.</summary>
     Private Function RunStatement(ByVal typState As BatchState, ByVal sUnit As String, Optional ByVal bKeep As Boolean = True) As DataTable
-        Dim dicColumnNames As New Dictionary(Of String, String)
-        sUnit = SqlRewrites.InlineFunctions(sUnit, typState.Masked, _conConnection.Functions, AddressOf TableFunctionColumns, dicColumnNames)
+        sUnit = SqlRewrites.InlineFunctions(sUnit, typState.Masked, _conConnection.Functions, AddressOf TableFunctionColumns)
         Dim sSQL As String = SqlRewrites.Unmask(SqlRewrites.RewriteStatement(sUnit, typState.Masked), typState.Masked)
         Dim dtResult As DataTable = Nothing
 
@@ -291,7 +290,7 @@ Public Class StandInCommand
 
             Using rdrResult As SqliteDataReader = cmdSqlite.ExecuteReader()
                 If rdrResult.FieldCount > 0 Then
-                    dtResult = ReadTable(rdrResult, dicColumnNames.ToDictionary(Function(kvp) SqlRewrites.Unmask(kvp.Key, typState.Masked), Function(kvp) kvp.Value, StringComparer.OrdinalIgnoreCase))
+                    dtResult = ReadTable(rdrResult)
                     If bKeep Then typState.Result.Tables.Add(dtResult)
                 ElseIf rdrResult.RecordsAffected > 0 AndAlso Regex.IsMatch(sUnit, "^(INSERT|UPDATE|DELETE)\b", RegexOptions.IgnoreCase) Then
                     typState.Result.RecordsAffected += rdrResult.RecordsAffected
@@ -334,10 +333,9 @@ Public Class StandInCommand
 
     ''' <summary>
     ''' Reads a result set into a DataTable without key constraints; repeated names get 1, 2, ..
-    ''' (as SqlClient's adapters do); a column without declared type takes the type of its values. A
-    ''' column of a table function's row read through an APPLY takes its name from dicColumnNames.
+    ''' (as SqlClient's adapters do); a column without declared type takes the type of its values.
     ''' </summary>
-    Private Shared Function ReadTable(ByVal rdrResult As SqliteDataReader, ByVal dicColumnNames As Dictionary(Of String, String)) As DataTable
+    Private Shared Function ReadTable(ByVal rdrResult As SqliteDataReader) As DataTable
         Dim dtResult As New DataTable("Table")
         Dim lstRows As New List(Of Object())
         Do While rdrResult.Read()
@@ -356,7 +354,6 @@ Public Class StandInCommand
         For iColumn As Integer = 0 To rdrResult.FieldCount - 1
             Dim i As Integer = iColumn
             Dim sName As String = rdrResult.GetName(i)
-            If dicColumnNames.ContainsKey(sName) Then sName = dicColumnNames(sName)
             If sName = "" Then sName = "Column" & (i + 1)
             Dim sUnique As String = sName
             Dim iSuffix As Integer = 0
