@@ -4896,3 +4896,154 @@ CREATE TABLE [EventFieldSetup] (
 )
 GO
 
+
+-- ================================================================ The database's own procedures and functions
+-- Each written from what its callers in the code do with it; plain statements over the parameters.
+
+-- The start of the shift a moment falls in (the shift's start time on the moment's day, or the day
+-- before for a shift that runs over midnight and a moment before its start time); no row for an
+-- unknown shift. ShiftReportingDate and ShiftStartDateOnly are that start's date.
+CREATE FUNCTION [dbo].[GetCompletionShiftDetails] (@CompletionDate datetime, @ShiftID bigint)
+RETURNS TABLE
+AS
+RETURN (
+    SELECT [ShiftStartDateTime], CAST(CAST([ShiftStartDateTime] AS DATE) AS DATETIME) AS [ShiftReportingDate], CAST(CAST([ShiftStartDateTime] AS DATE) AS DATETIME) AS [ShiftStartDateOnly]
+    FROM (SELECT DATEADD(minute, DATEPART(hour, [StartTime]) * 60 + DATEPART(minute, [StartTime]),
+                         DATEADD(day, CASE WHEN [RunsOverMidnight] <> 0 AND DATEPART(hour, @CompletionDate) * 60 + DATEPART(minute, @CompletionDate) < DATEPART(hour, [StartTime]) * 60 + DATEPART(minute, [StartTime]) THEN -1 ELSE 0 END,
+                                 CAST(CAST(@CompletionDate AS DATE) AS DATETIME))) AS [ShiftStartDateTime]
+          FROM [Shift] WHERE [ID] = @ShiftID) AS [StartOfShift]
+)
+GO
+
+-- The effective date of a debtor's price in force on @SearchDate for the pricing code and its 12
+-- table IDs (as clsPricingEffectiveDate.GetPricingEffectiveDate finds it with every table searched).
+CREATE FUNCTION [dbo].[GetDebtorPricingHeader] (@PricingCodeID bigint, @PricingTableID_1 bigint, @PricingTableID_2 bigint, @PricingTableID_3 bigint, @PricingTableID_4 bigint,
+                                              @PricingTableID_5 bigint, @PricingTableID_6 bigint, @PricingTableID_7 bigint, @PricingTableID_8 bigint, @PricingTableID_9 bigint,
+                                              @PricingTableID_10 bigint, @PricingTableID_11 bigint, @PricingTableID_12 bigint, @SearchDate datetime)
+RETURNS TABLE
+AS
+RETURN (
+    SELECT TOP 1 [PED].* FROM [PricingHeader] AS [PH] INNER JOIN [PricingEffectiveDate] AS [PED] ON [PED].[PricingHeaderID] = [PH].[ID]
+    WHERE [PH].[PricingCodeID] = @PricingCodeID AND [PH].[PricingTableID_1] = @PricingTableID_1 AND [PH].[PricingTableID_2] = @PricingTableID_2
+      AND [PH].[PricingTableID_3] = @PricingTableID_3 AND [PH].[PricingTableID_4] = @PricingTableID_4 AND [PH].[PricingTableID_5] = @PricingTableID_5
+      AND [PH].[PricingTableID_6] = @PricingTableID_6 AND [PH].[PricingTableID_7] = @PricingTableID_7 AND [PH].[PricingTableID_8] = @PricingTableID_8
+      AND [PH].[PricingTableID_9] = @PricingTableID_9 AND [PH].[PricingTableID_10] = @PricingTableID_10 AND [PH].[PricingTableID_11] = @PricingTableID_11
+      AND [PH].[PricingTableID_12] = @PricingTableID_12
+      AND [PED].[EffectiveDate] <= @SearchDate AND ([PED].[EndDate] IS NULL OR [PED].[EndDate] > @SearchDate) AND [PED].[Active] = 1
+    ORDER BY [PED].[EffectiveDate] DESC, [PED].[ID] DESC
+)
+GO
+
+-- The master batch at the top of a batch card's master batch (itself when it has none above it).
+CREATE FUNCTION [dbo].[GetTopMostMasterBatch] (@BatchCardID bigint)
+RETURNS bigint
+AS
+BEGIN
+    RETURN ISNULL((SELECT CASE WHEN [MB].[TopMostMasterBatchID] > 0 THEN [MB].[TopMostMasterBatchID] ELSE [MB].[ID] END
+                   FROM [VALLATRO_BatchCard] AS [BC] INNER JOIN [VALLATRO_MasterBatch] AS [MB] ON [MB].[ID] = [BC].[MasterBatchID] WHERE [BC].[ID] = @BatchCardID), 0)
+END
+GO
+
+-- The depot a route starts from (@ToDepot 0) or ends at (@ToDepot 1): its first or last depot line.
+CREATE FUNCTION [dbo].[GetRouteCodeDepotID] (@RouteHeaderID bigint, @ToDepot int)
+RETURNS bigint
+AS
+BEGIN
+    RETURN ISNULL((SELECT TOP 1 [ReferenceID] FROM [RouteLines] WHERE [RouteHeaderID] = @RouteHeaderID AND [RefType] = 3
+                   ORDER BY CASE WHEN @ToDepot = 1 THEN -[Sequence] ELSE [Sequence] END, CASE WHEN @ToDepot = 1 THEN -[ID] ELSE [ID] END), 0)
+END
+GO
+
+-- The fleet numbers and the registrations of a manifest's vehicle and of the fleet linked to it, comma-separated.
+CREATE FUNCTION [dbo].[ConcatManifestFleet] (@ManifestID bigint)
+RETURNS nvarchar(max)
+AS
+BEGIN
+    RETURN ISNULL((SELECT STRING_AGG([F].[FleetNo], ', ') FROM [Fleet] AS [F]
+                   WHERE [F].[ID] IN (SELECT [FleetID] FROM [TMS_Manifest] WHERE [ID] = @ManifestID UNION SELECT [FleetID] FROM [TMS_ManifestFleet] WHERE [ManifestID] = @ManifestID)), '')
+END
+GO
+
+CREATE FUNCTION [dbo].[ConcatManifestRego] (@ManifestID bigint)
+RETURNS nvarchar(max)
+AS
+BEGIN
+    RETURN ISNULL((SELECT STRING_AGG([F].[RegistrationNo], ', ') FROM [Fleet] AS [F]
+                   WHERE [F].[ID] IN (SELECT [FleetID] FROM [TMS_Manifest] WHERE [ID] = @ManifestID UNION SELECT [FleetID] FROM [TMS_ManifestFleet] WHERE [ManifestID] = @ManifestID)), '')
+END
+GO
+
+-- The code and description of each client preference's value (DefaultID, a [Param] row), which
+-- the preference listing shows; a DefaultID that names no row leaves both empty (listed as invalid).
+CREATE PROCEDURE [dbo].[PopulateClientPrefDefaultDesc]
+AS
+UPDATE [ClientPreferences] SET [DefaultCode] = ISNULL((SELECT [Code] FROM [Param] WHERE [Param].[ID] = [ClientPreferences].[DefaultID]), ''),
+                               [DefaultDesc] = ISNULL((SELECT [Description] FROM [Param] WHERE [Param].[ID] = [ClientPreferences].[DefaultID]), '')
+GO
+
+-- An e-mail log's status from its lines' (EMAILLOGDETAIL_STATUS by EnumEmailLogDetailStatus, the
+-- header's EMAILLOG_STATUS by EnumEmailLogStatus): Fail when a line failed (3, 5, 10, 23);
+-- Incomplete when every line has a bad address (24); Complete when every line is done (sent 1,
+-- 2, completed 6, 21, cancelled 9, 22); In progress when some are; else Pending.
+CREATE PROCEDURE [dbo].[UpdateEmailLogHeaderStatus] @EmailLogHeaderID bigint
+AS
+UPDATE [EmailLogHeader] SET [LastUpdated] = GETDATE(), [StatusID] = ISNULL((SELECT TOP 1 [ID] FROM [Param] WHERE [Param] = 'EMAILLOG_STATUS' AND [NumField1] =
+    (SELECT CASE WHEN SUM(CASE WHEN [S].[NumField1] IN (3, 5, 10, 23) THEN 1 ELSE 0 END) > 0 THEN 4
+                 WHEN COUNT(*) > 0 AND SUM(CASE WHEN [S].[NumField1] = 24 THEN 1 ELSE 0 END) = COUNT(*) THEN 5
+                 WHEN COUNT(*) > 0 AND SUM(CASE WHEN [S].[NumField1] IN (1, 2, 6, 9, 21, 22) THEN 1 ELSE 0 END) = COUNT(*) THEN 3
+                 WHEN SUM(CASE WHEN [S].[NumField1] IN (1, 2, 6, 9, 21, 22) THEN 1 ELSE 0 END) > 0 THEN 2
+                 ELSE 1 END
+     FROM [EmailLogLines] AS [L] LEFT JOIN [Param] AS [S] ON [S].[ID] = [L].[StatusID] WHERE [L].[HeaderID] = @EmailLogHeaderID)), [StatusID])
+WHERE [ID] = @EmailLogHeaderID
+GO
+
+CREATE PROCEDURE [dbo].[UpdateEmailLogHeaderStatus_ByLineID] @EmailLogLineID bigint
+AS
+DECLARE @EmailLogHeaderID bigint
+SELECT @EmailLogHeaderID = [HeaderID] FROM [EmailLogLines] WHERE [ID] = @EmailLogLineID
+EXEC [dbo].[UpdateEmailLogHeaderStatus] @EmailLogHeaderID
+GO
+
+-- A sender/receiver made from a new debtor: its number, name, contact and delivery address.
+CREATE PROCEDURE [dbo].[CreateSendRecvFromDebtor] @DebtorID bigint
+AS
+INSERT INTO [SenderReceiver] ([Code], [Name], [ContactPerson], [AddressID], [DebtorID], [DebtorDefault], [Active], [DateCreated])
+SELECT [DebtorNo], [DebtorName], [OperationalContactPerson], [OperationalAddressID], [ID], 1, 1, GETDATE() FROM [Debtor] WHERE [ID] = @DebtorID
+GO
+
+-- The batch cards under a master batch, top cards first, each with its depth below them: one row
+-- of two comma-separated lists that line up by position (empty when there are none).
+CREATE PROCEDURE [dbo].[VALLATRO_MasterBatchGetSubBatches] @MasterBatchID bigint
+AS
+WITH [Cards] ([ID], [Depth]) AS (
+    SELECT [ID], 0 FROM [VALLATRO_BatchCard] WHERE [MasterBatchID] = @MasterBatchID AND [ParentBatchCardID] = 0
+    UNION ALL
+    SELECT [BC].[ID], [Cards].[Depth] + 1 FROM [VALLATRO_BatchCard] AS [BC] INNER JOIN [Cards] ON [BC].[ParentBatchCardID] = [Cards].[ID]
+)
+SELECT ISNULL(STRING_AGG(CAST([ID] AS nvarchar(20)), ','), '') AS [BatchCardIDs], ISNULL(STRING_AGG(CAST([Depth] AS nvarchar(20)), ','), '') AS [Depths] FROM [Cards]
+GO
+
+-- Each line of a stocktake that has counts takes their total as its count.
+CREATE PROCEDURE [dbo].[SummariseCountLines] @StocktakeID bigint
+AS
+UPDATE [StocktakeLine] SET [CountQty] = (SELECT SUM([CountQty]) FROM [StocktakeLineCount] WHERE [StocktakeLineCount].[StocktakeLineID] = [StocktakeLine].[ID])
+WHERE [StocktakeID] = @StocktakeID AND EXISTS (SELECT 1 FROM [StocktakeLineCount] WHERE [StocktakeLineCount].[StocktakeLineID] = [StocktakeLine].[ID])
+GO
+
+-- A consignment delivered: its manifest lines not yet delivered or completed become Delivered
+-- (TRACKING_STATUS 6), and the consignment itself (CONSIGN_OPER_STATUS 5).
+CREATE PROCEDURE [dbo].[DeliverConsignment] @ConsignmentID bigint
+AS
+UPDATE [TMS_ManifestLine] SET [LineStatusID] = (SELECT [ID] FROM [Param] WHERE [Param] = 'TRACKING_STATUS' AND [NumField1] = 6), [LastMovementDate] = GETDATE()
+WHERE [ConsignmentID] = @ConsignmentID AND [LineStatusID] NOT IN (SELECT [ID] FROM [Param] WHERE [Param] = 'TRACKING_STATUS' AND [NumField1] IN (6, 7))
+UPDATE [TMS_Consignment] SET [PhysicalStatusID] = (SELECT [ID] FROM [Param] WHERE [Param] = 'CONSIGN_OPER_STATUS' AND [NumField1] = 5), [LastUpdated] = GETDATE()
+WHERE [ID] = @ConsignmentID
+GO
+
+-- A stock order that a handheld receipt starts: principal, warehouse, reference, the user,
+-- customer reference and instructions; the caller reads its ID as the connection's identity.
+CREATE PROCEDURE [dbo].[InsertStockOrder] @PrincipalID bigint, @WarehouseID bigint, @Reference nvarchar(255), @UserID bigint, @CustomerReference nvarchar(255), @Instructions nvarchar(max)
+AS
+INSERT INTO [StockOrder] ([PrincipalID], [WarehouseID], [Reference], [EnteredByID], [LastUserID], [CustomerReference], [Instructions], [OrderDate], [DateEntered], [LastUpdated])
+VALUES (@PrincipalID, @WarehouseID, ISNULL(@Reference, ''), @UserID, @UserID, ISNULL(@CustomerReference, ''), ISNULL(@Instructions, ''), GETDATE(), GETDATE(), GETDATE())
+GO

@@ -2,13 +2,14 @@
 ' This module holds every rewrite from the project's T-SQL / Access SQL to SQLite, each small and
 ' named here, and nothing else: masking of literals (N'..', [dbo]., Access #dates#, date literal
 ' forms), splitting of batches without semicolons, and the rewrites of one statement (TOP,
-' alias = expression in a select list, ISNULL,
+' alias = expression in a select list, ISNULL, STRING_AGG, a number written before a word,
 ' @@IDENTITY/SCOPE_IDENTITY, @@ROWCOUNT, DATEADD/DATEDIFF/DATEPART parts, YEAR/MONTH/DAY, Now(), RIGHT, CONVERT/CAST
 ' (to dates, DECIMAL(p, s) to text), + beside text, DELETE without FROM, UPDATE/DELETE
 ' .. FROM .. JOIN, (SELECT) UNION (SELECT), CREATE TABLE identity keys, (MAX) and case-insensitive
 ' text; bit and datetime stay, as Mono.Data.Sqlite reads them as Boolean and DateTime). The
 ' functions SQLite lacks (GETDATE, DATEADD, LIKE with [..] classes, ...) are in StandInFunctions;
-' the scalar functions a schema script creates are put in place of their calls here.
+' the functions a schema script creates are put in place of their calls here (a table function's
+' rows in a FROM, or through json_each for an APPLY).
 Imports System.Globalization
 Imports System.Text
 Imports System.Text.RegularExpressions
@@ -453,6 +454,8 @@ Friend Module SqlRewrites
         sText = Regex.Replace(sText, "(?<=\x01\d+\x01\s*)\+|\+(?=\s*\x01\d+\x01)", "||")
         ' Rows changed by the last INSERT/UPDATE/DELETE.
         sText = Regex.Replace(sText, "@@ROWCOUNT\b", "changes()", RX_OPT)
+        ' STRING_AGG(text, separator) is SQLite's group_concat.
+        sText = Regex.Replace(sText, "\bSTRING_AGG\s*\(", "group_concat(", RX_OPT)
         ' ISNULL(a, b) is a keyword in SQLite: IFNULL does the same.
         sText = Regex.Replace(sText, "\bISNULL\s*\(", "IFNULL(", RX_OPT)
         ' The date part of DATEADD/DATEDIFF/DATEPART goes in as text to the stand-in's functions.
