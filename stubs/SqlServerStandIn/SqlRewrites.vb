@@ -160,7 +160,7 @@ Friend Module SqlRewrites
 
     Private ReadOnly _sStatementWords As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
         "INSERT", "UPDATE", "DELETE", "DECLARE", "IF", "EXEC", "EXECUTE", "CREATE", "DROP", "ALTER",
-        "TRUNCATE", "PRINT", "COMMIT", "ROLLBACK", "WHILE", "RETURN"}
+        "TRUNCATE", "PRINT", "COMMIT", "ROLLBACK", "WHILE", "RETURN", "OPEN", "FETCH", "CLOSE", "DEALLOCATE"}
     Private ReadOnly _sSetOptions As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
         "NOCOUNT", "ANSI_NULLS", "ANSI_PADDING", "ANSI_WARNINGS", "QUOTED_IDENTIFIER", "IDENTITY_INSERT",
         "XACT_ABORT", "DATEFORMAT", "TRANSACTION", "ARITHABORT", "CONCAT_NULL_YIELDS_NULL", "LANGUAGE",
@@ -219,7 +219,7 @@ Friend Module SqlRewrites
                     ElseIf _sStatementWords.Contains(sWord) Then
                         bBefore = Not ((sWord = "DELETE" OrElse sWord = "UPDATE") AndAlso (sPrev = "ON" OrElse sPrev = "FOR"))
                     ElseIf sWord = "SELECT" Then
-                        bBefore = Not (sPrev = "UNION" OrElse sPrev = "ALL" OrElse sPrev = "EXCEPT" OrElse sPrev = "INTERSECT" OrElse sPrev = "AS" OrElse
+                        bBefore = Not (sPrev = "UNION" OrElse sPrev = "ALL" OrElse sPrev = "EXCEPT" OrElse sPrev = "INTERSECT" OrElse sPrev = "AS" OrElse sPrev = "FOR" OrElse
                                        sFirst = "WITH" OrElse (sFirst = "INSERT" AndAlso Not bValues AndAlso Not bSelect))
                     ElseIf sWord = "SET" Then
                         bBefore = sNext.StartsWith("@") OrElse _sSetOptions.Contains(sNext)

@@ -1,7 +1,7 @@
 ' Stand-in for SQL Server and the MS Access engine on SQLite (Mono.Data.Sqlite): not a database server.
 ' A command runs a T-SQL batch: it splits it into statements (SqlRewrites), keeps DECLAREd
-' variables, follows IF [NOT] EXISTS .. ELSE and BEGIN .. END, and hands each statement, rewritten,
-' to SQLite. Result sets come back as DataTables through a DataTableReader. A CREATE FUNCTION or
+' variables, table variables (as temporary tables) and cursors, follows IF [NOT] EXISTS .. ELSE,
+' WHILE and BEGIN .. END, and hands each statement, rewritten, to SQLite. Result sets come back as DataTables through a DataTableReader. A CREATE FUNCTION or
 ' CREATE PROCEDURE batch keeps its text in the database: a function is put in place of its calls,
 ' a procedure's statements run on EXEC with its arguments bound. A CREATE TABLE gets triggers
 ' that store its bit columns as SQL Server does.
@@ -104,6 +104,12 @@ Public Class StandInCommand
         Public IsSingle As Boolean
         ''' <summary>False in a procedure's body: only its own parameters and variables are bound there.</summary>
         Public UsesCommandParameters As Boolean = True
+        ''' <summary>Each table variable's temporary table.</summary>
+        Public ReadOnly TableVariables As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+        ''' <summary>Each cursor's SELECT, and once open its rows still to fetch.</summary>
+        Public ReadOnly Cursors As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+        Public ReadOnly CursorRows As New Dictionary(Of String, Queue(Of DataRow))(StringComparer.OrdinalIgnoreCase)
+        Public FetchStatus As Integer = -1
     End Class
 
     ''' <summary>Runs the batch; any failure leaves as a DbException.</summary>
@@ -124,9 +130,13 @@ Public Class StandInCommand
             End If
             typState.Units = SqlRewrites.SplitStatements(typState.Masked.Text)
             typState.IsSingle = typState.Units.Count = 1
-            Do While typState.Position < typState.Units.Count
-                RunUnit(typState, True)
-            Loop
+            Try
+                Do While typState.Position < typState.Units.Count
+                    RunUnit(typState, True)
+                Loop
+            Finally
+                DropTableVariables(typState)
+            End Try
             Return typState.Result
         Catch ex As DbException
             Throw
@@ -159,8 +169,45 @@ Public Class StandInCommand
                     typState.Position += 1
                     If typState.Position < typState.Units.Count Then RunUnit(typState, bExecute AndAlso Not bCondition)
                 End If
+            Case "WHILE"
+                ' The unit after the condition runs again while the condition holds.
+                Dim iBody As Integer = typState.Position
+                Do
+                    typState.Position = iBody
+                    Dim bCondition As Boolean = bExecute AndAlso Convert.ToInt64(Evaluate(typState, "CASE WHEN " & sUnit.Substring(5) & " THEN 1 ELSE 0 END")) = 1
+                    If typState.Position < typState.Units.Count Then RunUnit(typState, bCondition)
+                    If Not bCondition Then Exit Do
+                Loop
+            Case "OPEN"
+                If Not bExecute Then Exit Select
+                Dim sCursor As String = sUnit.Substring(4).Trim()
+                typState.CursorRows(sCursor) = New Queue(Of DataRow)(RunStatement(typState, typState.Cursors(sCursor), False).Rows.Cast(Of DataRow))
+            Case "FETCH"
+                If Not bExecute Then Exit Select
+                Dim mtcFetch As Match = Regex.Match(sUnit, "^FETCH\s+(?:NEXT\s+)?FROM\s+(\w+)\s+INTO\s+(.*)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+                Dim queRows As Queue(Of DataRow) = typState.CursorRows(mtcFetch.Groups(1).Value)
+                typState.FetchStatus = If(queRows.Count > 0, 0, -1)
+                If queRows.Count = 0 Then Exit Select
+                Dim drwFetched As DataRow = queRows.Dequeue()
+                Dim lstInto As List(Of String) = SqlRewrites.SplitList(mtcFetch.Groups(2).Value)
+                For i As Integer = 0 To lstInto.Count - 1
+                    typState.Variables(lstInto(i).Trim()) = drwFetched(i)
+                Next
+            Case "CLOSE", "DEALLOCATE"
+                If bExecute Then typState.CursorRows.Remove(Regex.Replace(sUnit, "^\w+\s+", "").Trim())
             Case "DECLARE"
                 If Not bExecute Then Exit Select
+                Dim mtcTable As Match = Regex.Match(sUnit, "^DECLARE\s+(@\w+)\s+(?:AS\s+)?TABLE\s*(\(.*\))\s*$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+                Dim mtcCursor As Match = Regex.Match(sUnit, "^DECLARE\s+(\w+)\s+CURSOR\b.*?\bFOR\s+(.*)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+                If mtcTable.Success Then
+                    ' A table variable is a temporary table of this connection, dropped when the batch ends.
+                    typState.TableVariables(mtcTable.Groups(1).Value) = "[StandIn_" & Guid.NewGuid().ToString("N") & "]"
+                    RunStatement(typState, "CREATE TEMP TABLE " & typState.TableVariables(mtcTable.Groups(1).Value) & " " & mtcTable.Groups(2).Value, False)
+                    Exit Select
+                ElseIf mtcCursor.Success Then
+                    typState.Cursors(mtcCursor.Groups(1).Value) = mtcCursor.Groups(2).Value
+                    Exit Select
+                End If
                 For Each mtcVar As Match In Regex.Matches(sUnit.Substring(7), "(@\w+)\s+(?:AS\s+)?\w+(?:\s*\([^)]*\))?(?:\s*=\s*([^,]+))?", RegexOptions.IgnoreCase)
                     typState.Variables(mtcVar.Groups(1).Value) = If(mtcVar.Groups(2).Success, Evaluate(typState, mtcVar.Groups(2).Value), DBNull.Value)
                 Next
@@ -237,9 +284,13 @@ Public Class StandInCommand
 
         typBody.Masked = SqlRewrites.Mask(rtnCalled.Body)
         typBody.Units = SqlRewrites.SplitStatements(typBody.Masked.Text)
-        Do While typBody.Position < typBody.Units.Count
-            RunUnit(typBody, True)
-        Loop
+        Try
+            Do While typBody.Position < typBody.Units.Count
+                RunUnit(typBody, True)
+            Loop
+        Finally
+            DropTableVariables(typBody)
+        End Try
 
         For Each kvpOutput As KeyValuePair(Of String, String) In dicOutputs
             typState.Variables(kvpOutput.Value) = typBody.Variables(kvpOutput.Key)
@@ -266,8 +317,22 @@ Public Class StandInCommand
         Return dtValue.Rows(0)(0)
     End Function
 
+    Private Sub DropTableVariables(ByVal typState As BatchState)
+        For Each sTable As String In typState.TableVariables.Values
+            Using cmdDrop As New SqliteCommand("DROP TABLE IF EXISTS temp." & sTable, _conConnection.InnerConnection)
+                cmdDrop.ExecuteNonQuery()
+            End Using
+        Next
+        typState.TableVariables.Clear()
+    End Sub
+
     ''' <summary>Rewrites and runs one masked statement; its rows are added to the result when bKeep.</summary>
     Private Function RunStatement(ByVal typState As BatchState, ByVal sUnit As String, Optional ByVal bKeep As Boolean = True) As DataTable
+        ' A table variable names its temporary table; @@FETCH_STATUS is the last FETCH's.
+        For Each kvpTable As KeyValuePair(Of String, String) In typState.TableVariables
+            sUnit = Regex.Replace(sUnit, Regex.Escape(kvpTable.Key) & "\b", kvpTable.Value, RegexOptions.IgnoreCase)
+        Next
+        sUnit = Regex.Replace(sUnit, "@@FETCH_STATUS\b", typState.FetchStatus.ToString(), RegexOptions.IgnoreCase)
         sUnit = SqlRewrites.InlineFunctions(sUnit, typState.Masked, _conConnection.Functions, AddressOf TableFunctionColumns)
         Dim sSQL As String = SqlRewrites.Unmask(SqlRewrites.RewriteStatement(sUnit, typState.Masked), typState.Masked)
         Dim dtResult As DataTable = Nothing
