@@ -6952,3 +6952,76 @@ AS
 INSERT INTO [StockOrder] ([PrincipalID], [WarehouseID], [Reference], [EnteredByID], [LastUserID], [CustomerReference], [Instructions], [OrderDate], [DateEntered], [LastUpdated])
 VALUES (@PrincipalID, @WarehouseID, ISNULL(@Reference, ''), @UserID, @UserID, ISNULL(@CustomerReference, ''), ISNULL(@Instructions, ''), GETDATE(), GETDATE(), GETDATE())
 GO
+
+-- The consignment photos handheld devices sent, in the order they came.
+CREATE PROCEDURE [dbo].[PDA_ConsignmentPhotos_GetPhotoQueue]
+AS
+SELECT * FROM [PDA_ConsignmentPhotoQueue] ORDER BY [ID]
+GO
+
+-- A manifest's lines numbered 1, 2, .. (OrderPosition) by delivery run, drop sequence and code of
+-- the receiver, consignment number and item number, as clsTMS_Manifest.ResequenceManifestConsignments orders them.
+CREATE PROCEDURE [dbo].[ReorderManifestLinesDG] @ManifestID bigint
+AS
+UPDATE [TMS_ManifestLine] SET [LastMovementDate] = GETDATE(), [OrderPosition] = (
+    SELECT [Position] FROM (
+        SELECT [ML].[ID], ROW_NUMBER() OVER (ORDER BY ISNULL([REC].[DeliveryRunID], 0), ISNULL([REC].[DropSequence], 0), ISNULL([REC].[Code], ''),
+                                                      ISNULL([CN].[Consignment_Number], ''), ISNULL([CNIL].[ItemNo], 0), [ML].[ID]) AS [Position]
+        FROM [TMS_ManifestLine] AS [ML]
+        LEFT JOIN [TMS_CNItemLine] AS [CNIL] ON [CNIL].[ID] = [ML].[CNItemLineID]
+        LEFT JOIN [TMS_ConsignmentLine] AS [CNL] ON [CNL].[ID] = [CNIL].[ConsignmentLineID]
+        LEFT JOIN [TMS_Consignment] AS [CN] ON [CN].[ID] = [CNL].[ConsignmentID]
+        LEFT JOIN [SenderReceiver] AS [REC] ON [REC].[ID] = [CN].[ReceiverID]
+        WHERE [ML].[ManifestID] = @ManifestID) AS [Sequence]
+    WHERE [Sequence].[ID] = [TMS_ManifestLine].[ID])
+WHERE [ManifestID] = @ManifestID
+GO
+
+-- A new price range [@StartDate, @EndDate) of a pricing header (no end date: open) against the
+-- header's ranges already there (each in force from EffectiveDate up to, not on, EndDate), as
+-- clsPricing's multiple-range save calls them in this order: a range spanning the new one is
+-- split, its part after the new range copied with its quantity breaks; ranges running into the
+-- new one end at its start, ranges running out of it start at its end; ranges inside it go.
+CREATE FUNCTION [dbo].[Pricing_MultiRanges_Exist] (@PricingHeaderID bigint, @StartDate datetime, @EndDate datetime)
+RETURNS bigint
+AS
+BEGIN
+    RETURN ISNULL((SELECT TOP 1 [ID] FROM [PricingEffectiveDate] WHERE [PricingHeaderID] = @PricingHeaderID
+                   AND (@EndDate IS NULL OR [EffectiveDate] < @EndDate) AND ([EndDate] IS NULL OR [EndDate] > @StartDate) ORDER BY [ID]), 0)
+END
+GO
+
+CREATE PROCEDURE [dbo].[Pricing_MultiRanges_Create2ndRecordFromExisting] @PricingHeaderID bigint, @StartDate datetime, @EndDate datetime
+AS
+DECLARE @SpanningID bigint
+DECLARE @SecondID bigint
+SELECT @SpanningID = [ID] FROM [PricingEffectiveDate] WHERE [PricingHeaderID] = @PricingHeaderID AND @EndDate IS NOT NULL
+    AND [EffectiveDate] < @StartDate AND ([EndDate] IS NULL OR [EndDate] > @EndDate)
+IF @SpanningID IS NOT NULL
+BEGIN
+    INSERT INTO [PricingEffectiveDate] ([PricingHeaderID], [EffectiveDate], [EndDate], [ReviewDate], [FixedValue], [MinimumValue], [Active], [Notes], [CreatedByID], [DateCreated],
+                                        [UpdatedByID], [DateUpdated], [SupplierID], [ClaimAmount], [MaximumQtyTypeEnum], [MaximumQty], [Comments])
+    SELECT [PricingHeaderID], @EndDate, [EndDate], [ReviewDate], [FixedValue], [MinimumValue], [Active], [Notes], [CreatedByID], GETDATE(),
+           [UpdatedByID], GETDATE(), [SupplierID], [ClaimAmount], [MaximumQtyTypeEnum], [MaximumQty], [Comments]
+    FROM [PricingEffectiveDate] WHERE [ID] = @SpanningID
+    SET @SecondID = SCOPE_IDENTITY()
+    INSERT INTO [PricingQuantityBreak] ([PricingEffectiveDateID], [QtyFrom], [QtyTo], [FixedValue], [ValuePerUnit])
+    SELECT @SecondID, [QtyFrom], [QtyTo], [FixedValue], [ValuePerUnit] FROM [PricingQuantityBreak] WHERE [PricingEffectiveDateID] = @SpanningID
+END
+GO
+
+CREATE PROCEDURE [dbo].[Pricing_MultiRanges_UpdateExistingStartAndEndDate] @PricingHeaderID bigint, @StartDate datetime, @EndDate datetime
+AS
+UPDATE [PricingEffectiveDate] SET [EndDate] = @StartDate, [DateUpdated] = GETDATE()
+WHERE [PricingHeaderID] = @PricingHeaderID AND [EffectiveDate] < @StartDate AND ([EndDate] IS NULL OR [EndDate] > @StartDate)
+UPDATE [PricingEffectiveDate] SET [EffectiveDate] = @EndDate, [DateUpdated] = GETDATE()
+WHERE [PricingHeaderID] = @PricingHeaderID AND @EndDate IS NOT NULL AND [EffectiveDate] >= @StartDate AND [EffectiveDate] < @EndDate AND ([EndDate] IS NULL OR [EndDate] > @EndDate)
+GO
+
+CREATE PROCEDURE [dbo].[Pricing_MultiRanges_DeleteOverlaping] @PricingHeaderID bigint, @StartDate datetime, @EndDate datetime
+AS
+DELETE FROM [PricingQuantityBreak] WHERE [PricingEffectiveDateID] IN (SELECT [ID] FROM [PricingEffectiveDate] WHERE [PricingHeaderID] = @PricingHeaderID
+    AND [EffectiveDate] >= @StartDate AND (@EndDate IS NULL OR ([EndDate] IS NOT NULL AND [EndDate] <= @EndDate)))
+DELETE FROM [PricingEffectiveDate] WHERE [PricingHeaderID] = @PricingHeaderID
+    AND [EffectiveDate] >= @StartDate AND (@EndDate IS NULL OR ([EndDate] IS NOT NULL AND [EndDate] <= @EndDate))
+GO
