@@ -121,6 +121,29 @@ Public Class StandInFormsTests
     End Sub
 
     <Fact>
+    Public Sub Procedures_SplitAPriceRangeThatSpansANewOne()
+        ' A price in force from 1 January with no end, and a quantity break on it.
+        Dim lCodeID As Long = Insert("INSERT INTO [Param] ([Param], [Code], [Description]) VALUES ('PRICING_CODE', 'RANGES', 'Ranges')", Nothing)
+        Dim lHeaderID As Long = Insert("INSERT INTO [PricingHeader] ([PricingCodeID], [PricingTableID_1]) VALUES (@Code, 12)", New Hashtable From {{"@Code", lCodeID}})
+        Dim lFirstID As Long = Insert("INSERT INTO [PricingEffectiveDate] ([PricingHeaderID], [EffectiveDate], [FixedValue], [Active]) VALUES (@Header, @From, 10, 1)",
+                                      New Hashtable From {{"@Header", lHeaderID}, {"@From", New Date(2026, 1, 1)}})
+        Insert("INSERT INTO [PricingQuantityBreak] ([PricingEffectiveDateID], [QtyFrom], [QtyTo], [FixedValue]) VALUES (@Range, 0, 100, 9)", New Hashtable From {{"@Range", lFirstID}})
+
+        ' March at 12: January and February keep 10, and so does April on.
+        Dim typPricing As New cls_Pricing
+        typPricing.Pricing.ID = lHeaderID
+        typPricing.Pricing.PricingCodeID = lCodeID
+        typPricing.Pricing.PricingTableID_1 = 12
+        typPricing.Pricing.PricingEffectiveDate = New cls_PricingEffectiveDate With {.PricingHeaderID = lHeaderID, .EffectiveDate = New Date(2026, 3, 1), .EndDate = New Date(2026, 4, 1), .FixedValue = 12, .Active = 1}
+        Dim sSQL As String = DBStructure.clsPricing.GetSQL_SavePricingMultipleRanges(typPricing, gtypConnection, False)
+        Assert.True(gtypConnection.dbcConnector.ExecSQL(sSQL), "" & gtypConnection.dbcConnector.GetErrorException?.Message)
+
+        Dim dtsRanges As DataSet = gtypConnection.dbcConnector.GetDataSet("SELECT [EffectiveDate], [EndDate], [FixedValue], (SELECT COUNT(*) FROM [PricingQuantityBreak] WHERE [PricingEffectiveDateID] = [PricingEffectiveDate].[ID]) AS [Breaks] FROM [PricingEffectiveDate] ORDER BY [EffectiveDate]")
+        Assert.Equal({"2026-01-01 2026-03-01 10 1", "2026-03-01 2026-04-01 12 0", "2026-04-01  10 1"},
+                     dtsRanges.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", If(IsDBNull(r(0)), "", CDate(r(0)).ToString("yyyy-MM-dd")), If(IsDBNull(r(1)), "", CDate(r(1)).ToString("yyyy-MM-dd")), CDbl(r(2)), r(3))))
+    End Sub
+
+    <Fact>
     Public Sub NewJob_TakesItsNumberOnAConnectionOfItsOwn_WhileTheJobsTransactionIsOpen()
         Insert("INSERT INTO [Param] ([Param], [Code], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES ('AUTO_NUMBER', 'COMMON_NUMBER', 4, 1, 'MFG_Job', 'JobNumber', 'J')", Nothing)
         Dim swWatch As Stopwatch = Stopwatch.StartNew()
