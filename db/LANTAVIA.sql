@@ -9038,3 +9038,9 @@ DELETE FROM [PricingQuantityBreak] WHERE [PricingEffectiveDateID] IN (SELECT [ID
 DELETE FROM [PricingEffectiveDate] WHERE [PricingHeaderID] = @PricingHeaderID
     AND [EffectiveDate] >= @StartDate AND (@EndDate IS NULL OR ([EndDate] IS NOT NULL AND [EndDate] <= @EndDate))
 GO
+
+-- The answers a handheld gave to the receipt questions of a stock order, in their order.
+CREATE PROCEDURE [dbo].[GetServerStockOrderAnswers] @StockOrderID bigint
+AS
+SELECT * FROM [ServerStockOrderAnswer] WHERE [StockOrderID] = @StockOrderID ORDER BY [StockOrderLineID], [DisplayOrder], [ID]
+GO
