@@ -147,8 +147,9 @@ Public Class StandInFormsTests
     Public Sub NewJob_TakesItsNumberOnAConnectionOfItsOwn_WhileTheJobsTransactionIsOpen()
         Insert("INSERT INTO [Param] ([Param], [Code], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES ('AUTO_NUMBER', 'COMMON_NUMBER', 4, 1, 'MFG_Job', 'JobNumber', 'J')", Nothing)
         Dim swWatch As Stopwatch = Stopwatch.StartNew()
-        Dim typJob As New cls_MFG_Job With {.JobNumber = "", .ProductID = 3, .Quantity = 2, .ScheduledStartDate = Today}
-        Assert.True(New DBStructure.clsMFGJob(gtypConnection).InsertMFG_Job(typJob, True, gtypConnection), "" & gtypConnection.dbcConnector.GetErrorException?.Message)
+        Dim typJob As New cls_MFG_Job With {.JobNumber = "", .ProductID = 3, .Quantity = 2, .ScheduledStartDate = Today, .Processes = {}, .OperationLines = {},
+                                           .CompletionLines = {}, .ScrapLines = {}, .VarianceLines = {}, .ExternalMovementLines = {}}
+        Assert.True(New DBStructure.clsMFGJob(gtypConnection).InsertMFG_Job(typJob, True, gtypConnection), gchlHandler.GetMessageHistory())
         Assert.True(swWatch.Elapsed.TotalSeconds < 20, "the job took " & swWatch.Elapsed.TotalSeconds & " s")
         Assert.Equal("J0001", gtypConnection.dbcConnector.GetDataSet("SELECT [JobNumber] FROM [MFG_Job]").Tables(0).Rows(0)(0).ToString)
     End Sub
