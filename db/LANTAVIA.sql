@@ -10056,3 +10056,202 @@ CREATE PROCEDURE [dbo].[GetServerStockOrderAnswers] @StockOrderID bigint
 AS
 SELECT * FROM [ServerStockOrderAnswer] WHERE [StockOrderID] = @StockOrderID ORDER BY [StockOrderLineID], [DisplayOrder], [ID]
 GO
+
+-- ---------------------------------------------------------------- A customer order picked on a handheld (the server's queue, clsServerQueue)
+-- The order's stock is committed per batch ([WMS_ProdWHBatch].[CommittedQty], the larger of its
+-- shipped and ordered stock quantity) and reserved per stock row ([WMS_ProdWHBatchBin].[ReservedQty],
+-- its shipped stock quantity): in each batch line's own row, or, once picked to the order's
+-- dispatch bin, in that bin's row of the same stock; as clsCustomerOrderBatchDetail's
+-- GetSQL_RollbackCommitmentsBatch / GetSQL_ReApplyCommitmentsBatch / GetSQL_RollbackReservations
+-- take them off and put them back. Quantities in stock units are the line's unit times its
+-- [ProdAltUOM].[ConversionQty].
+
+-- The order's commitments and reservations taken off, before its batch lines are saved again.
+CREATE PROCEDURE [dbo].[RollbackCustOrder] @CustomerOrderID bigint
+AS
+DECLARE @WasPicked int
+DECLARE @DispatchBinID bigint
+SELECT @WasPicked = ISNULL([WasPicked], 0) FROM [CustomerOrder] WHERE [ID] = @CustomerOrderID
+SELECT @DispatchBinID = ISNULL([DispatchBinID], 0) FROM [CustomerOrder] WHERE [ID] = @CustomerOrderID
+UPDATE [WMS_ProdWHBatch] SET [CommittedQty] = [CommittedQty] - [Lines].[SOHQuantity]
+FROM [WMS_ProdWHBatch] INNER JOIN (
+    SELECT SUM(CASE WHEN [D].[SOHQtyShipped] > [D].[SOHQtyOrdered] THEN [D].[SOHQtyShipped] ELSE [D].[SOHQtyOrdered] END) AS [SOHQuantity],
+           CASE WHEN [Batch].[ID] IS NOT NULL THEN [Batch].[ID] ELSE [D].[SerialBatchID] END AS [BatchID]
+    FROM [CustomerOrderBatchDetail] AS [D]
+    LEFT JOIN [WMS_ProdWHBatchBin] AS [Bin] ON [Bin].[ID] = [D].[ProdWHBatchBinID]
+    LEFT JOIN [WMS_ProdWHBatch] AS [Batch] ON [Batch].[ProductID] = [Bin].[ProductID] AND [Batch].[PrincipalID] = [Bin].[PrincipalID] AND [Batch].[WarehouseID] = [Bin].[WarehouseID]
+        AND [Batch].[Serial_Batch] = [Bin].[Serial_Batch] AND [Batch].[GradeID] = [Bin].[GradeID]
+        AND ([Batch].[UseByDate] = [Bin].[UseByDate] OR ([Batch].[UseByDate] IS NULL AND [Bin].[UseByDate] IS NULL))
+        AND ([Batch].[MfgDate] = [Bin].[MfgDate] OR ([Batch].[MfgDate] IS NULL AND [Bin].[MfgDate] IS NULL))
+    WHERE [D].[CustomerOrderID] = @CustomerOrderID
+    GROUP BY [D].[SerialBatchID], [Batch].[ID]) AS [Lines] ON [Lines].[BatchID] = [WMS_ProdWHBatch].[ID]
+IF @WasPicked = 1 AND @DispatchBinID > 0
+    UPDATE [WMS_ProdWHBatchBin] SET [ReservedQty] = [ReservedQty] - [Lines].[SOHQuantity]
+    FROM [WMS_ProdWHBatchBin] INNER JOIN (
+        SELECT SUM([D].[SOHQtyShipped]) AS [SOHQuantity], [Bin].[ProductID], [Bin].[Serial_Batch], [Bin].[GradeID], [Bin].[UseByDate], [Bin].[MfgDate], [Bin].[StockNotesID]
+        FROM [CustomerOrderBatchDetail] AS [D] INNER JOIN [WMS_ProdWHBatchBin] AS [Bin] ON [Bin].[ID] = [D].[ProdWHBatchBinID]
+        WHERE [D].[CustomerOrderID] = @CustomerOrderID
+        GROUP BY [Bin].[ProductID], [Bin].[Serial_Batch], [Bin].[GradeID], [Bin].[UseByDate], [Bin].[MfgDate], [Bin].[StockNotesID]) AS [Lines]
+    ON [Lines].[ProductID] = [WMS_ProdWHBatchBin].[ProductID] AND [Lines].[Serial_Batch] = [WMS_ProdWHBatchBin].[Serial_Batch] AND [Lines].[GradeID] = [WMS_ProdWHBatchBin].[GradeID]
+        AND ([Lines].[UseByDate] = [WMS_ProdWHBatchBin].[UseByDate] OR ([Lines].[UseByDate] IS NULL AND [WMS_ProdWHBatchBin].[UseByDate] IS NULL))
+        AND ([Lines].[MfgDate] = [WMS_ProdWHBatchBin].[MfgDate] OR ([Lines].[MfgDate] IS NULL AND [WMS_ProdWHBatchBin].[MfgDate] IS NULL))
+        AND [Lines].[StockNotesID] = [WMS_ProdWHBatchBin].[StockNotesID]
+    WHERE [WMS_ProdWHBatchBin].[BinLocationID] = @DispatchBinID AND [WMS_ProdWHBatchBin].[BinLocationID] <> -99
+ELSE
+    UPDATE [WMS_ProdWHBatchBin] SET [ReservedQty] = [ReservedQty] - [Lines].[SOHQuantity]
+    FROM [WMS_ProdWHBatchBin] INNER JOIN (
+        SELECT SUM([SOHQtyShipped]) AS [SOHQuantity], [ProdWHBatchBinID] FROM [CustomerOrderBatchDetail]
+        WHERE [CustomerOrderID] = @CustomerOrderID AND [ProdWHBatchBinID] > 0 GROUP BY [ProdWHBatchBinID]) AS [Lines] ON [Lines].[ProdWHBatchBinID] = [WMS_ProdWHBatchBin].[ID]
+    WHERE [WMS_ProdWHBatchBin].[BinLocationID] <> -99
+GO
+
+-- The order's commitments put back from its batch lines as they now stand.
+CREATE PROCEDURE [dbo].[UpdateCustOrdCommitments] @CustomerOrderID bigint
+AS
+UPDATE [WMS_ProdWHBatch] SET [CommittedQty] = [CommittedQty] + [Lines].[SOHQuantity]
+FROM [WMS_ProdWHBatch] INNER JOIN (
+    SELECT SUM(CASE WHEN [D].[SOHQtyShipped] > [D].[SOHQtyOrdered] THEN [D].[SOHQtyShipped] ELSE [D].[SOHQtyOrdered] END) AS [SOHQuantity],
+           CASE WHEN [Batch].[ID] IS NOT NULL THEN [Batch].[ID] ELSE [D].[SerialBatchID] END AS [BatchID]
+    FROM [CustomerOrderBatchDetail] AS [D]
+    LEFT JOIN [WMS_ProdWHBatchBin] AS [Bin] ON [Bin].[ID] = [D].[ProdWHBatchBinID]
+    LEFT JOIN [WMS_ProdWHBatch] AS [Batch] ON [Batch].[ProductID] = [Bin].[ProductID] AND [Batch].[PrincipalID] = [Bin].[PrincipalID] AND [Batch].[WarehouseID] = [Bin].[WarehouseID]
+        AND [Batch].[Serial_Batch] = [Bin].[Serial_Batch] AND [Batch].[GradeID] = [Bin].[GradeID]
+        AND ([Batch].[UseByDate] = [Bin].[UseByDate] OR ([Batch].[UseByDate] IS NULL AND [Bin].[UseByDate] IS NULL))
+        AND ([Batch].[MfgDate] = [Bin].[MfgDate] OR ([Batch].[MfgDate] IS NULL AND [Bin].[MfgDate] IS NULL))
+    WHERE [D].[CustomerOrderID] = @CustomerOrderID
+    GROUP BY [D].[SerialBatchID], [Batch].[ID]) AS [Lines] ON [Lines].[BatchID] = [WMS_ProdWHBatch].[ID]
+GO
+
+-- One picked batch line of the order, in the arguments' order (clsServerQueue): its stock row
+-- (the order's principal and warehouse, the bin, batch, grade, dates and stock notes), quantities
+-- in the line's unit and in stock units; an unpicked line of the same batch and grade gives way
+-- to it. The order line's shipped quantity adds it.
+CREATE PROCEDURE [dbo].[SaveCustOrdBatchLine] @CustomerOrderID bigint, @CustomerOrderLineID bigint, @SerialBatch nvarchar(255), @QtyOrdered decimal(18,6),
+    @QtyShipped decimal(18,6), @QtyPicked decimal(18,6), @PickedFlag int, @BinLocationID bigint, @GradeID bigint, @UseByDate datetime, @MfgDate datetime,
+    @PackageID bigint, @ScannedFlag int, @PickUOMPickedQty decimal(18,6), @PickUOMShippedQty decimal(18,6), @PickProdAltUOMID bigint, @ProductID bigint,
+    @NotesID bigint = 0, @StockNotes nvarchar(max) = NULL, @LabelPrintCount int = 0
+AS
+DECLARE @PrincipalID bigint
+DECLARE @WarehouseID bigint
+DECLARE @Conversion float
+DECLARE @BatchBinID bigint
+DECLARE @BatchID bigint
+SELECT @PrincipalID = [PrincipalID] FROM [CustomerOrder] WHERE [ID] = @CustomerOrderID
+SELECT @WarehouseID = [WarehouseID] FROM [CustomerOrder] WHERE [ID] = @CustomerOrderID
+IF ISNULL(@ProductID, 0) = 0
+    SELECT @ProductID = [ProductID] FROM [CustomerOrderLine] WHERE [ID] = @CustomerOrderLineID
+SET @Conversion = ISNULL((SELECT [ProdAltUOM].[ConversionQty] FROM [CustomerOrderLine] INNER JOIN [ProdAltUOM] ON [ProdAltUOM].[ID] = [CustomerOrderLine].[ProductUOMID]
+                          WHERE [CustomerOrderLine].[ID] = @CustomerOrderLineID AND [ProdAltUOM].[ConversionQty] <> 0), 1)
+SELECT @BatchBinID = [ID] FROM [WMS_ProdWHBatchBin] WHERE [PrincipalID] = @PrincipalID AND [ProductID] = @ProductID AND [WarehouseID] = @WarehouseID
+    AND [BinLocationID] = @BinLocationID AND [Serial_Batch] = ISNULL(@SerialBatch, '') AND [GradeID] = ISNULL(@GradeID, 0) AND [StockNotesID] = ISNULL(@NotesID, 0)
+    AND ([UseByDate] = @UseByDate OR ([UseByDate] IS NULL AND @UseByDate IS NULL)) AND ([MfgDate] = @MfgDate OR ([MfgDate] IS NULL AND @MfgDate IS NULL))
+SELECT @BatchID = [ID] FROM [WMS_ProdWHBatch] WHERE [PrincipalID] = @PrincipalID AND [ProductID] = @ProductID AND [WarehouseID] = @WarehouseID
+    AND [Serial_Batch] = ISNULL(@SerialBatch, '') AND [GradeID] = ISNULL(@GradeID, 0)
+    AND ([UseByDate] = @UseByDate OR ([UseByDate] IS NULL AND @UseByDate IS NULL)) AND ([MfgDate] = @MfgDate OR ([MfgDate] IS NULL AND @MfgDate IS NULL))
+DELETE FROM [CustomerOrderBatchDetail] WHERE [CustomerOrderLineID] = @CustomerOrderLineID AND [QtyShipped] = 0 AND [QtyPicked] = 0
+    AND [SerialBatch] = ISNULL(@SerialBatch, '') AND [GradeID] = ISNULL(@GradeID, 0)
+INSERT INTO [CustomerOrderBatchDetail] ([CustomerOrderID], [CustomerOrderLineID], [ProductID], [ProdWHBatchBinID], [SerialBatchID], [SerialBatch], [GradeID], [UseByDate], [MfgDate],
+    [QtyOrdered], [QtyPicked], [QtyShipped], [SOHQtyOrdered], [SOHQtyShipped], [PackageID], [PickedFlag], [ScannedFlag], [PickProdAltUOMID], [PickUOMPickedQty], [PickUOMShippedQty])
+VALUES (@CustomerOrderID, @CustomerOrderLineID, @ProductID, ISNULL(@BatchBinID, 0), ISNULL(@BatchID, 0), ISNULL(@SerialBatch, ''), ISNULL(@GradeID, 0), @UseByDate, @MfgDate,
+    @QtyOrdered, @QtyPicked, @QtyShipped, @QtyOrdered * @Conversion, @QtyShipped * @Conversion, ISNULL(@PackageID, 0), ISNULL(@PickedFlag, 0), ISNULL(@ScannedFlag, 0),
+    ISNULL(@PickProdAltUOMID, 0), ISNULL(@PickUOMPickedQty, 0), ISNULL(@PickUOMShippedQty, 0))
+UPDATE [CustomerOrderLine] SET [QtyShipped] = [QtyShipped] + @QtyShipped WHERE [ID] = @CustomerOrderLineID
+GO
+
+-- Stock a handheld picked from another bin than the one it stood in: @Qty (the line's unit) of the
+-- batch moved from its row in @FromBinLocationID to its row in @ToBinLocationID (made when the bin
+-- holds none), with the two movement transactions (StockTransType.STOCKMOVEMENT, 3).
+CREATE PROCEDURE [dbo].[PickCustOrderkMoveStock] @CustomerOrderLineID bigint, @FromBinLocationID bigint, @Qty decimal(18,6), @SerialBatch nvarchar(255), @GradeID bigint,
+    @UseByDate datetime, @MfgDate datetime, @ToBinLocationID bigint, @UserID bigint, @ProductID bigint = 0
+AS
+DECLARE @CustomerOrderID bigint
+DECLARE @FromID bigint
+DECLARE @ToID bigint
+DECLARE @Conversion float
+DECLARE @SOHQty decimal(18,6)
+SELECT @CustomerOrderID = [CustomerOrderID] FROM [CustomerOrderLine] WHERE [ID] = @CustomerOrderLineID
+IF ISNULL(@ProductID, 0) = 0
+    SELECT @ProductID = [ProductID] FROM [CustomerOrderLine] WHERE [ID] = @CustomerOrderLineID
+SET @Conversion = ISNULL((SELECT [ProdAltUOM].[ConversionQty] FROM [CustomerOrderLine] INNER JOIN [ProdAltUOM] ON [ProdAltUOM].[ID] = [CustomerOrderLine].[ProductUOMID]
+                          WHERE [CustomerOrderLine].[ID] = @CustomerOrderLineID AND [ProdAltUOM].[ConversionQty] <> 0), 1)
+SET @SOHQty = @Qty * @Conversion
+SELECT @FromID = MIN([Bin].[ID]) FROM [WMS_ProdWHBatchBin] AS [Bin] INNER JOIN [CustomerOrder] AS [CO] ON [CO].[ID] = @CustomerOrderID
+WHERE [Bin].[PrincipalID] = [CO].[PrincipalID] AND [Bin].[WarehouseID] = [CO].[WarehouseID] AND [Bin].[ProductID] = @ProductID AND [Bin].[BinLocationID] = @FromBinLocationID
+    AND [Bin].[Serial_Batch] = ISNULL(@SerialBatch, '') AND [Bin].[GradeID] = ISNULL(@GradeID, 0)
+    AND ([Bin].[UseByDate] = @UseByDate OR ([Bin].[UseByDate] IS NULL AND @UseByDate IS NULL)) AND ([Bin].[MfgDate] = @MfgDate OR ([Bin].[MfgDate] IS NULL AND @MfgDate IS NULL))
+IF NOT EXISTS (SELECT 1 FROM [WMS_ProdWHBatchBin] AS [Bin] INNER JOIN [WMS_ProdWHBatchBin] AS [Source] ON [Source].[ID] = @FromID
+               WHERE [Bin].[BinLocationID] = @ToBinLocationID AND [Bin].[PrincipalID] = [Source].[PrincipalID] AND [Bin].[WarehouseID] = [Source].[WarehouseID]
+                 AND [Bin].[ProductID] = [Source].[ProductID] AND [Bin].[Serial_Batch] = [Source].[Serial_Batch] AND [Bin].[GradeID] = [Source].[GradeID] AND [Bin].[StockNotesID] = [Source].[StockNotesID]
+                 AND ([Bin].[UseByDate] = [Source].[UseByDate] OR ([Bin].[UseByDate] IS NULL AND [Source].[UseByDate] IS NULL))
+                 AND ([Bin].[MfgDate] = [Source].[MfgDate] OR ([Bin].[MfgDate] IS NULL AND [Source].[MfgDate] IS NULL)))
+    INSERT INTO [WMS_ProdWHBatchBin] ([PrincipalID], [ProductID], [WarehouseID], [BinLocationID], [GradeID], [Serial_Batch], [UseByDate], [MfgDate], [StockNotesID])
+    SELECT [PrincipalID], [ProductID], [WarehouseID], @ToBinLocationID, [GradeID], [Serial_Batch], [UseByDate], [MfgDate], [StockNotesID] FROM [WMS_ProdWHBatchBin] WHERE [ID] = @FromID
+SELECT @ToID = MIN([Bin].[ID]) FROM [WMS_ProdWHBatchBin] AS [Bin] INNER JOIN [WMS_ProdWHBatchBin] AS [Source] ON [Source].[ID] = @FromID
+WHERE [Bin].[BinLocationID] = @ToBinLocationID AND [Bin].[PrincipalID] = [Source].[PrincipalID] AND [Bin].[WarehouseID] = [Source].[WarehouseID]
+    AND [Bin].[ProductID] = [Source].[ProductID] AND [Bin].[Serial_Batch] = [Source].[Serial_Batch] AND [Bin].[GradeID] = [Source].[GradeID] AND [Bin].[StockNotesID] = [Source].[StockNotesID]
+    AND ([Bin].[UseByDate] = [Source].[UseByDate] OR ([Bin].[UseByDate] IS NULL AND [Source].[UseByDate] IS NULL))
+    AND ([Bin].[MfgDate] = [Source].[MfgDate] OR ([Bin].[MfgDate] IS NULL AND [Source].[MfgDate] IS NULL))
+UPDATE [WMS_ProdWHBatchBin] SET [SOHQty] = [SOHQty] - @SOHQty, [LastMovement] = GETDATE() WHERE [ID] = @FromID
+UPDATE [WMS_ProdWHBatchBin] SET [SOHQty] = [SOHQty] + @SOHQty, [LastMovement] = GETDATE() WHERE [ID] = @ToID
+INSERT INTO [WMS_StockTransaction] ([PrincipalID], [ProductID], [WarehouseID], [BinLocationID], [Serial_Batch], [GradeID], [Qty], [TransactionQty], [TransactionDate], [TransactionType],
+    [DocumentDate], [ReferenceID], [ReferenceDetailLineID], [Reference], [UserID], [UOMID], [UseByDate], [MfgDate], [StockNotesID])
+SELECT [Bin].[PrincipalID], [Bin].[ProductID], [Bin].[WarehouseID], [Bin].[BinLocationID], [Bin].[Serial_Batch], [Bin].[GradeID],
+    CASE WHEN [Bin].[ID] = @FromID THEN -@SOHQty ELSE @SOHQty END, CASE WHEN [Bin].[ID] = @FromID THEN -@Qty ELSE @Qty END, GETDATE(), 3,
+    GETDATE(), @CustomerOrderID, @CustomerOrderLineID, [CO].[OrderNo], @UserID, [COL].[ProductUOMID], [Bin].[UseByDate], [Bin].[MfgDate], [Bin].[StockNotesID]
+FROM [WMS_ProdWHBatchBin] AS [Bin] INNER JOIN [CustomerOrderLine] AS [COL] ON [COL].[ID] = @CustomerOrderLineID INNER JOIN [CustomerOrder] AS [CO] ON [CO].[ID] = @CustomerOrderID
+WHERE [Bin].[ID] IN (@FromID, @ToID)
+GO
+
+-- The order picked: the stock of its batch lines moved from their rows into the order's dispatch
+-- bin (rows made there when missing, with the movement transactions) and reserved there, or, with
+-- no dispatch bin, reserved in their own rows; the order marked picked by the user. The last
+-- argument (the queue always passes 0) is not used: no caller says what it stands for.
+CREATE PROCEDURE [dbo].[PickCustOrder] @CustomerOrderID bigint, @UserID bigint, @Option int = 0
+AS
+DECLARE @DispatchBinID bigint
+SELECT @DispatchBinID = ISNULL([DispatchBinID], 0) FROM [CustomerOrder] WHERE [ID] = @CustomerOrderID
+IF @DispatchBinID > 0
+BEGIN
+    INSERT INTO [WMS_ProdWHBatchBin] ([PrincipalID], [ProductID], [WarehouseID], [BinLocationID], [GradeID], [Serial_Batch], [UseByDate], [MfgDate], [StockNotesID])
+    SELECT DISTINCT [Bin].[PrincipalID], [Bin].[ProductID], [Bin].[WarehouseID], @DispatchBinID, [Bin].[GradeID], [Bin].[Serial_Batch], [Bin].[UseByDate], [Bin].[MfgDate], [Bin].[StockNotesID]
+    FROM [CustomerOrderBatchDetail] AS [D] INNER JOIN [WMS_ProdWHBatchBin] AS [Bin] ON [Bin].[ID] = [D].[ProdWHBatchBinID]
+    WHERE [D].[CustomerOrderID] = @CustomerOrderID AND [D].[SOHQtyShipped] <> 0 AND NOT EXISTS (
+        SELECT 1 FROM [WMS_ProdWHBatchBin] AS [Dsp] WHERE [Dsp].[BinLocationID] = @DispatchBinID AND [Dsp].[PrincipalID] = [Bin].[PrincipalID] AND [Dsp].[WarehouseID] = [Bin].[WarehouseID]
+            AND [Dsp].[ProductID] = [Bin].[ProductID] AND [Dsp].[Serial_Batch] = [Bin].[Serial_Batch] AND [Dsp].[GradeID] = [Bin].[GradeID] AND [Dsp].[StockNotesID] = [Bin].[StockNotesID]
+            AND ([Dsp].[UseByDate] = [Bin].[UseByDate] OR ([Dsp].[UseByDate] IS NULL AND [Bin].[UseByDate] IS NULL))
+            AND ([Dsp].[MfgDate] = [Bin].[MfgDate] OR ([Dsp].[MfgDate] IS NULL AND [Bin].[MfgDate] IS NULL)))
+    INSERT INTO [WMS_StockTransaction] ([PrincipalID], [ProductID], [WarehouseID], [BinLocationID], [Serial_Batch], [GradeID], [Qty], [TransactionQty], [TransactionDate], [TransactionType],
+        [DocumentDate], [ReferenceID], [ReferenceDetailLineID], [Reference], [UserID], [UOMID], [UseByDate], [MfgDate], [StockNotesID], [PackageID])
+    SELECT [Bin].[PrincipalID], [Bin].[ProductID], [Bin].[WarehouseID], [Moves].[BinLocationID], [Bin].[Serial_Batch], [Bin].[GradeID], [Moves].[Sign] * [D].[SOHQtyShipped],
+        [Moves].[Sign] * [D].[QtyShipped], GETDATE(), 3, GETDATE(), @CustomerOrderID, [D].[CustomerOrderLineID], [CO].[OrderNo], @UserID, [COL].[ProductUOMID],
+        [Bin].[UseByDate], [Bin].[MfgDate], [Bin].[StockNotesID], [D].[PackageID]
+    FROM [CustomerOrderBatchDetail] AS [D] INNER JOIN [WMS_ProdWHBatchBin] AS [Bin] ON [Bin].[ID] = [D].[ProdWHBatchBinID]
+    INNER JOIN [CustomerOrder] AS [CO] ON [CO].[ID] = [D].[CustomerOrderID] INNER JOIN [CustomerOrderLine] AS [COL] ON [COL].[ID] = [D].[CustomerOrderLineID]
+    INNER JOIN (SELECT -1 AS [Sign], [ID], [BinLocationID] FROM [WMS_ProdWHBatchBin] UNION ALL SELECT 1, [ID], @DispatchBinID FROM [WMS_ProdWHBatchBin]) AS [Moves] ON [Moves].[ID] = [Bin].[ID]
+    WHERE [D].[CustomerOrderID] = @CustomerOrderID AND [D].[SOHQtyShipped] <> 0 AND [Bin].[BinLocationID] <> @DispatchBinID
+    UPDATE [WMS_ProdWHBatchBin] SET [SOHQty] = [SOHQty] - [Lines].[SOHQuantity], [LastMovement] = GETDATE()
+    FROM [WMS_ProdWHBatchBin] INNER JOIN (
+        SELECT SUM([SOHQtyShipped]) AS [SOHQuantity], [ProdWHBatchBinID] FROM [CustomerOrderBatchDetail]
+        WHERE [CustomerOrderID] = @CustomerOrderID GROUP BY [ProdWHBatchBinID]) AS [Lines] ON [Lines].[ProdWHBatchBinID] = [WMS_ProdWHBatchBin].[ID]
+    WHERE [WMS_ProdWHBatchBin].[BinLocationID] <> @DispatchBinID
+    UPDATE [WMS_ProdWHBatchBin] SET [SOHQty] = [SOHQty] + [Lines].[MovedQuantity], [ReservedQty] = [ReservedQty] + [Lines].[SOHQuantity], [LastMovement] = GETDATE()
+    FROM [WMS_ProdWHBatchBin] INNER JOIN (
+        SELECT SUM([D].[SOHQtyShipped]) AS [SOHQuantity], SUM(CASE WHEN [Bin].[BinLocationID] <> @DispatchBinID THEN [D].[SOHQtyShipped] ELSE 0 END) AS [MovedQuantity],
+               [Bin].[PrincipalID], [Bin].[WarehouseID], [Bin].[ProductID], [Bin].[Serial_Batch], [Bin].[GradeID], [Bin].[UseByDate], [Bin].[MfgDate], [Bin].[StockNotesID]
+        FROM [CustomerOrderBatchDetail] AS [D] INNER JOIN [WMS_ProdWHBatchBin] AS [Bin] ON [Bin].[ID] = [D].[ProdWHBatchBinID]
+        WHERE [D].[CustomerOrderID] = @CustomerOrderID
+        GROUP BY [Bin].[PrincipalID], [Bin].[WarehouseID], [Bin].[ProductID], [Bin].[Serial_Batch], [Bin].[GradeID], [Bin].[UseByDate], [Bin].[MfgDate], [Bin].[StockNotesID]) AS [Lines]
+    ON [Lines].[PrincipalID] = [WMS_ProdWHBatchBin].[PrincipalID] AND [Lines].[WarehouseID] = [WMS_ProdWHBatchBin].[WarehouseID] AND [Lines].[ProductID] = [WMS_ProdWHBatchBin].[ProductID]
+        AND [Lines].[Serial_Batch] = [WMS_ProdWHBatchBin].[Serial_Batch] AND [Lines].[GradeID] = [WMS_ProdWHBatchBin].[GradeID] AND [Lines].[StockNotesID] = [WMS_ProdWHBatchBin].[StockNotesID]
+        AND ([Lines].[UseByDate] = [WMS_ProdWHBatchBin].[UseByDate] OR ([Lines].[UseByDate] IS NULL AND [WMS_ProdWHBatchBin].[UseByDate] IS NULL))
+        AND ([Lines].[MfgDate] = [WMS_ProdWHBatchBin].[MfgDate] OR ([Lines].[MfgDate] IS NULL AND [WMS_ProdWHBatchBin].[MfgDate] IS NULL))
+    WHERE [WMS_ProdWHBatchBin].[BinLocationID] = @DispatchBinID
+END
+ELSE
+    UPDATE [WMS_ProdWHBatchBin] SET [ReservedQty] = [ReservedQty] + [Lines].[SOHQuantity]
+    FROM [WMS_ProdWHBatchBin] INNER JOIN (
+        SELECT SUM([SOHQtyShipped]) AS [SOHQuantity], [ProdWHBatchBinID] FROM [CustomerOrderBatchDetail]
+        WHERE [CustomerOrderID] = @CustomerOrderID AND [ProdWHBatchBinID] > 0 GROUP BY [ProdWHBatchBinID]) AS [Lines] ON [Lines].[ProdWHBatchBinID] = [WMS_ProdWHBatchBin].[ID]
+    WHERE [WMS_ProdWHBatchBin].[BinLocationID] <> -99
+UPDATE [CustomerOrder] SET [WasPicked] = 1, [PickedByUserID] = @UserID, [LastUpdated] = GETDATE() WHERE [ID] = @CustomerOrderID
+GO

@@ -144,6 +144,51 @@ Public Class StandInFormsTests
     End Sub
 
     <Fact>
+    Public Sub Procedures_PickAnOrderFromTheHandheld_MoveItsStockToTheDispatchBin_AndCommitIt()
+        Assert.True(gsecSecurity.Login("admin", "admin", False))
+        ' Ten in bin A-01 by a stock adjustment; the handheld picks four of them in bin B-01 for dispatch bin DSP.
+        Dim lDebtorID As Long = Insert("INSERT INTO [Debtor] ([DebtorNo], [DebtorName]) VALUES ('CUST1', 'Customer One')", Nothing)
+        Dim lPrincipalID As Long = Insert("INSERT INTO [WMS_Principal] ([CustomerID]) VALUES (@DebtorID)", New Hashtable From {{"@DebtorID", lDebtorID}})
+        Dim lWarehouseID As Long = Insert("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES ('WH1', 'WH1')", Nothing)
+        Dim lBins As Long() = {"A-01", "B-01", "DSP"}.Select(Function(sBin) Insert("INSERT INTO [WMS_BinLocation] ([Code], [Description], [WarehouseID]) VALUES (@Code, @Code, @WarehouseID)",
+                                                                                      New Hashtable From {{"@Code", sBin}, {"@WarehouseID", lWarehouseID}})).ToArray
+        Dim lProductID As Long = Insert("INSERT INTO [Product] ([Code], [ShortDescription], [LongDescription]) VALUES ('BOLT', 'BOLT', 'BOLT')", Nothing)
+        Assert.True(DBStructure.clsProductWarehouse.InsertWMS_ProdWH(gtypConnection, New cls_WMS_ProdWH With {.ProductID = lProductID, .WarehouseID = lWarehouseID, .PrincipalID = lPrincipalID, .Active = YesNoType.Yes}))
+        Assert.True(DBStructure.clsStockAdjustment.SaveStockAdjustment({New cls_WMS_StockTransaction With {
+            .PrincipalID = lPrincipalID, .WarehouseID = lWarehouseID, .ProductID = lProductID, .BinLocationID = lBins(0), .Qty = 10, .TransactionQty = 10,
+            .TransactionType = StockTransType.STOCKADJUST, .TransactionDate = Now, .DocumentDate = Today, .UserID = gchlHandler.UserID, .Reference = "Count"}}, gtypConnection))
+
+        Dim typOrder As New cls_CustomerOrder With {.OrderNo = "CO1", .CustomerID = lDebtorID, .PrincipalID = lPrincipalID, .WarehouseID = lWarehouseID, .OrderDate = Today, .DeliveryDate = Today,
+            .DateEntered = Now, .LastUpdated = Now, .DeliveryRequired = YesNoType.No, .OperationalStatusID = DBStructure.clsCustomerOrderPhysicalStatusVariables.GetStatusID(eCustOrdPhysicalStatus.Unpicked, gtypConnection)}
+        typOrder.CustomerOrderLines.Add(New cls_CustomerOrderLine With {.LineNumber = "1", .ProductID = lProductID, .QtyOrdered = 4, .SOHQuantity = 4})
+        With gtypConnection.dbcConnector
+            Assert.True(.BeginTransaction())
+            Assert.True(.ExecTransaction(DBStructure.clsCustomerOrder.GetSQL_Insert_CustomerOrder(typOrder, gtypConnection)))
+            typOrder.ID = .Identity
+            Assert.True(DBStructure.clsCustomerOrder.UpdateCustomerOrder(typOrder, False, False, gtypConnection, Nothing, True))
+            Assert.True(.CommitTransaction())
+        End With
+        Insert("INSERT INTO [ServerCustomerOrderPick] ([CustomerOrderID], [DispatchBinID], [Notes]) VALUES (@OrderID, @DispatchBinID, '')", New Hashtable From {{"@OrderID", typOrder.ID}, {"@DispatchBinID", lBins(2)}})
+        Insert("INSERT INTO [ServerCustomerOrderPickBatches] ([CustomerOrderID], [CustomerOrderLineID], [ProductID], [SerialBatch], [BinLocationID], [StockBinLocationID], [GradeID], [NotesID], " &
+               "[QtyOrdered], [QtyPicked], [QtyShipped], [PickedFlag], [CreateSerial], [PackageID], [ScannedFlag], [PickUOMPickedQty], [PickUOMShippedQty], [PickProdAltUOMID]) " &
+               "VALUES (@OrderID, @LineID, @ProductID, '', @PickBin, @StockBin, 0, 0, 4, 4, 4, 1, 0, 0, 1, 4, 4, 0)",
+               New Hashtable From {{"@OrderID", typOrder.ID}, {"@LineID", typOrder.CustomerOrderLines(0).ID}, {"@ProductID", lProductID}, {"@PickBin", lBins(1)}, {"@StockBin", lBins(0)}})
+        Insert("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [UserID]) VALUES (@Type, @OrderID, @Action, GETDATE(), @UserID)",
+               New Hashtable From {{"@Type", CInt(eServerQueueReferenceType.CustomerOrder)}, {"@OrderID", typOrder.ID}, {"@Action", CInt(eServerQueueAction.PickDespatch)}, {"@UserID", gchlHandler.UserID}})
+
+        DBStructure.clsServerQueue.ProcessQueue(gtypConnection, Nothing, True)
+        Dim fnScalar As Func(Of String, Object) = Function(sSQL) gtypConnection.dbcConnector.GetDataSet(sSQL).Tables(0).Rows(0)(0)
+        Assert.Equal(0L, CLng(fnScalar("SELECT COUNT(*) FROM [ServerQueue]")))
+        ' Six left in A-01, none in B-01 that it passed through, four in the dispatch bin and reserved there for the order.
+        Dim dtsBins As DataSet = gtypConnection.dbcConnector.GetDataSet("SELECT [BinLocationID], [SOHQty], [ReservedQty] FROM [WMS_ProdWHBatchBin] ORDER BY [BinLocationID]")
+        Assert.Equal({lBins(0) & ":6:0", lBins(1) & ":0:0", lBins(2) & ":4:4"}, dtsBins.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r(0) & ":" & CDec(r(1)) & ":" & CDec(r(2))))
+        Assert.Equal(10D, CDec(fnScalar("SELECT SUM([SOHQty]) FROM [WMS_ProdWH]")))
+        Assert.Equal(4D, CDec(fnScalar("SELECT [CommittedQty] FROM [WMS_ProdWHBatch]")))
+        Assert.Equal(1, CInt(fnScalar("SELECT [WasPicked] FROM [CustomerOrder]")))
+        Assert.Equal(4D, CDec(fnScalar("SELECT SUM([SOHQtyShipped]) FROM [CustomerOrderBatchDetail]")))
+    End Sub
+
+    <Fact>
     Public Sub NewJob_TakesItsNumberOnAConnectionOfItsOwn_WhileTheJobsTransactionIsOpen()
         Insert("INSERT INTO [Param] ([Param], [Code], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES ('AUTO_NUMBER', 'COMMON_NUMBER', 4, 1, 'MFG_Job', 'JobNumber', 'J')", Nothing)
         Dim swWatch As Stopwatch = Stopwatch.StartNew()
