@@ -9971,11 +9971,15 @@ WHERE [ID] = @ConsignmentID
 GO
 
 -- A stock order that a handheld receipt starts: principal, warehouse, reference, the user,
--- customer reference and instructions; the caller reads its ID as the connection's identity.
+-- customer reference and instructions; entered (STOCK_ORDER_STATUS and STOCK_ORDER_FIN_STATUS 1,
+-- as clsCustomerOrder's transfer stock order starts). The caller reads its ID as the
+-- connection's identity.
 CREATE PROCEDURE [dbo].[InsertStockOrder] @PrincipalID bigint, @WarehouseID bigint, @Reference nvarchar(255), @UserID bigint, @CustomerReference nvarchar(255), @Instructions nvarchar(max)
 AS
-INSERT INTO [StockOrder] ([PrincipalID], [WarehouseID], [Reference], [EnteredByID], [LastUserID], [CustomerReference], [Instructions], [OrderDate], [DateEntered], [LastUpdated])
-VALUES (@PrincipalID, @WarehouseID, ISNULL(@Reference, ''), @UserID, @UserID, ISNULL(@CustomerReference, ''), ISNULL(@Instructions, ''), GETDATE(), GETDATE(), GETDATE())
+INSERT INTO [StockOrder] ([PrincipalID], [WarehouseID], [Reference], [EnteredByID], [LastUserID], [CustomerReference], [Instructions], [OrderDate], [DateEntered], [LastUpdated],
+                          [StatusID], [FinancialStatusID])
+VALUES (@PrincipalID, @WarehouseID, ISNULL(@Reference, ''), @UserID, @UserID, ISNULL(@CustomerReference, ''), ISNULL(@Instructions, ''), GETDATE(), GETDATE(), GETDATE(),
+        ISNULL((SELECT [ID] FROM [Param] WHERE [Param] = 'STOCK_ORDER_STATUS' AND [NumField1] = 1), 0), ISNULL((SELECT [ID] FROM [Param] WHERE [Param] = 'STOCK_ORDER_FIN_STATUS' AND [NumField1] = 1), 0))
 GO
 
 -- The consignment photos handheld devices sent, in the order they came.
