@@ -11912,3 +11912,436 @@ CREATE TABLE [EventFieldSetup] (
 )
 GO
 
+
+-- ================================================================ The database's own procedures and functions
+-- Each written from what its callers in the code do with it; plain statements over the parameters.
+
+-- The start of the shift a moment falls in (the shift's start time on the moment's day, or the day
+-- before for a shift that runs over midnight and a moment before its start time); no row for an
+-- unknown shift. ShiftReportingDate and ShiftStartDateOnly are that start's date.
+CREATE FUNCTION [dbo].[GetCompletionShiftDetails] (@CompletionDate datetime, @ShiftID bigint)
+RETURNS TABLE
+AS
+RETURN (
+    SELECT [ShiftStartDateTime], CAST(CAST([ShiftStartDateTime] AS DATE) AS DATETIME) AS [ShiftReportingDate], CAST(CAST([ShiftStartDateTime] AS DATE) AS DATETIME) AS [ShiftStartDateOnly]
+    FROM (SELECT DATEADD(minute, DATEPART(hour, [StartTime]) * 60 + DATEPART(minute, [StartTime]),
+                         DATEADD(day, CASE WHEN [RunsOverMidnight] <> 0 AND DATEPART(hour, @CompletionDate) * 60 + DATEPART(minute, @CompletionDate) < DATEPART(hour, [StartTime]) * 60 + DATEPART(minute, [StartTime]) THEN -1 ELSE 0 END,
+                                 CAST(CAST(@CompletionDate AS DATE) AS DATETIME))) AS [ShiftStartDateTime]
+          FROM [Shift] WHERE [ID] = @ShiftID) AS [StartOfShift]
+)
+GO
+
+-- The effective date of a debtor's price in force on @SearchDate for the pricing code and its 12
+-- table IDs (as clsPricingEffectiveDate.GetPricingEffectiveDate finds it with every table searched).
+CREATE FUNCTION [dbo].[GetDebtorPricingHeader] (@PricingCodeID bigint, @PricingTableID_1 bigint, @PricingTableID_2 bigint, @PricingTableID_3 bigint, @PricingTableID_4 bigint,
+                                              @PricingTableID_5 bigint, @PricingTableID_6 bigint, @PricingTableID_7 bigint, @PricingTableID_8 bigint, @PricingTableID_9 bigint,
+                                              @PricingTableID_10 bigint, @PricingTableID_11 bigint, @PricingTableID_12 bigint, @SearchDate datetime)
+RETURNS TABLE
+AS
+RETURN (
+    SELECT TOP 1 [PED].* FROM [PricingHeader] AS [PH] INNER JOIN [PricingEffectiveDate] AS [PED] ON [PED].[PricingHeaderID] = [PH].[ID]
+    WHERE [PH].[PricingCodeID] = @PricingCodeID AND [PH].[PricingTableID_1] = @PricingTableID_1 AND [PH].[PricingTableID_2] = @PricingTableID_2
+      AND [PH].[PricingTableID_3] = @PricingTableID_3 AND [PH].[PricingTableID_4] = @PricingTableID_4 AND [PH].[PricingTableID_5] = @PricingTableID_5
+      AND [PH].[PricingTableID_6] = @PricingTableID_6 AND [PH].[PricingTableID_7] = @PricingTableID_7 AND [PH].[PricingTableID_8] = @PricingTableID_8
+      AND [PH].[PricingTableID_9] = @PricingTableID_9 AND [PH].[PricingTableID_10] = @PricingTableID_10 AND [PH].[PricingTableID_11] = @PricingTableID_11
+      AND [PH].[PricingTableID_12] = @PricingTableID_12
+      AND [PED].[EffectiveDate] <= @SearchDate AND ([PED].[EndDate] IS NULL OR [PED].[EndDate] > @SearchDate) AND [PED].[Active] = 1
+    ORDER BY [PED].[EffectiveDate] DESC, [PED].[ID] DESC
+)
+GO
+
+-- The master batch at the top of a batch card's master batch (itself when it has none above it).
+CREATE FUNCTION [dbo].[GetTopMostMasterBatch] (@BatchCardID bigint)
+RETURNS bigint
+AS
+BEGIN
+    RETURN ISNULL((SELECT CASE WHEN [MB].[TopMostMasterBatchID] > 0 THEN [MB].[TopMostMasterBatchID] ELSE [MB].[ID] END
+                   FROM [VALLATRO_BatchCard] AS [BC] INNER JOIN [VALLATRO_MasterBatch] AS [MB] ON [MB].[ID] = [BC].[MasterBatchID] WHERE [BC].[ID] = @BatchCardID), 0)
+END
+GO
+
+-- The depot a route starts from (@ToDepot 0) or ends at (@ToDepot 1): its first or last depot line.
+CREATE FUNCTION [dbo].[GetRouteCodeDepotID] (@RouteHeaderID bigint, @ToDepot int)
+RETURNS bigint
+AS
+BEGIN
+    RETURN ISNULL((SELECT TOP 1 [ReferenceID] FROM [RouteLines] WHERE [RouteHeaderID] = @RouteHeaderID AND [RefType] = 3
+                   ORDER BY CASE WHEN @ToDepot = 1 THEN -[Sequence] ELSE [Sequence] END, CASE WHEN @ToDepot = 1 THEN -[ID] ELSE [ID] END), 0)
+END
+GO
+
+-- The fleet numbers and the registrations of a manifest's vehicle and of the fleet linked to it, comma-separated.
+CREATE FUNCTION [dbo].[ConcatManifestFleet] (@ManifestID bigint)
+RETURNS nvarchar(max)
+AS
+BEGIN
+    RETURN ISNULL((SELECT STRING_AGG([F].[FleetNo], ', ') FROM [Fleet] AS [F]
+                   WHERE [F].[ID] IN (SELECT [FleetID] FROM [TMS_Manifest] WHERE [ID] = @ManifestID UNION SELECT [FleetID] FROM [TMS_ManifestFleet] WHERE [ManifestID] = @ManifestID)), '')
+END
+GO
+
+CREATE FUNCTION [dbo].[ConcatManifestRego] (@ManifestID bigint)
+RETURNS nvarchar(max)
+AS
+BEGIN
+    RETURN ISNULL((SELECT STRING_AGG([F].[RegistrationNo], ', ') FROM [Fleet] AS [F]
+                   WHERE [F].[ID] IN (SELECT [FleetID] FROM [TMS_Manifest] WHERE [ID] = @ManifestID UNION SELECT [FleetID] FROM [TMS_ManifestFleet] WHERE [ManifestID] = @ManifestID)), '')
+END
+GO
+
+-- The code and description of each client preference's value (DefaultID, a [Param] row), which
+-- the preference listing shows; a DefaultID that names no row leaves both empty (listed as invalid).
+CREATE PROCEDURE [dbo].[PopulateClientPrefDefaultDesc]
+AS
+UPDATE [ClientPreferences] SET [DefaultCode] = ISNULL((SELECT [Code] FROM [Param] WHERE [Param].[ID] = [ClientPreferences].[DefaultID]), ''),
+                               [DefaultDesc] = ISNULL((SELECT [Description] FROM [Param] WHERE [Param].[ID] = [ClientPreferences].[DefaultID]), '')
+GO
+
+-- An e-mail log's status from its lines' (EMAILLOGDETAIL_STATUS by EnumEmailLogDetailStatus, the
+-- header's EMAILLOG_STATUS by EnumEmailLogStatus): Fail when a line failed (3, 5, 10, 23);
+-- Incomplete when every line has a bad address (24); Complete when every line is done (sent 1,
+-- 2, completed 6, 21, cancelled 9, 22); In progress when some are; else Pending.
+CREATE PROCEDURE [dbo].[UpdateEmailLogHeaderStatus] @EmailLogHeaderID bigint
+AS
+UPDATE [EmailLogHeader] SET [LastUpdated] = GETDATE(), [StatusID] = ISNULL((SELECT TOP 1 [ID] FROM [Param] WHERE [Param] = 'EMAILLOG_STATUS' AND [NumField1] =
+    (SELECT CASE WHEN SUM(CASE WHEN [S].[NumField1] IN (3, 5, 10, 23) THEN 1 ELSE 0 END) > 0 THEN 4
+                 WHEN COUNT(*) > 0 AND SUM(CASE WHEN [S].[NumField1] = 24 THEN 1 ELSE 0 END) = COUNT(*) THEN 5
+                 WHEN COUNT(*) > 0 AND SUM(CASE WHEN [S].[NumField1] IN (1, 2, 6, 9, 21, 22) THEN 1 ELSE 0 END) = COUNT(*) THEN 3
+                 WHEN SUM(CASE WHEN [S].[NumField1] IN (1, 2, 6, 9, 21, 22) THEN 1 ELSE 0 END) > 0 THEN 2
+                 ELSE 1 END
+     FROM [EmailLogLines] AS [L] LEFT JOIN [Param] AS [S] ON [S].[ID] = [L].[StatusID] WHERE [L].[HeaderID] = @EmailLogHeaderID)), [StatusID])
+WHERE [ID] = @EmailLogHeaderID
+GO
+
+CREATE PROCEDURE [dbo].[UpdateEmailLogHeaderStatus_ByLineID] @EmailLogLineID bigint
+AS
+DECLARE @EmailLogHeaderID bigint
+SELECT @EmailLogHeaderID = [HeaderID] FROM [EmailLogLines] WHERE [ID] = @EmailLogLineID
+EXEC [dbo].[UpdateEmailLogHeaderStatus] @EmailLogHeaderID
+GO
+
+-- A sender/receiver made from a new debtor: its number, name, contact and delivery address.
+CREATE PROCEDURE [dbo].[CreateSendRecvFromDebtor] @DebtorID bigint
+AS
+INSERT INTO [SenderReceiver] ([Code], [Name], [ContactPerson], [AddressID], [DebtorID], [DebtorDefault], [Active], [DateCreated])
+SELECT [DebtorNo], [DebtorName], [OperationalContactPerson], [OperationalAddressID], [ID], 1, 1, GETDATE() FROM [Debtor] WHERE [ID] = @DebtorID
+GO
+
+-- The batch cards under a master batch, top cards first, each with its depth below them: one row
+-- of two comma-separated lists that line up by position (empty when there are none).
+CREATE PROCEDURE [dbo].[VALLATRO_MasterBatchGetSubBatches] @MasterBatchID bigint
+AS
+WITH [Cards] ([ID], [Depth]) AS (
+    SELECT [ID], 0 FROM [VALLATRO_BatchCard] WHERE [MasterBatchID] = @MasterBatchID AND [ParentBatchCardID] = 0
+    UNION ALL
+    SELECT [BC].[ID], [Cards].[Depth] + 1 FROM [VALLATRO_BatchCard] AS [BC] INNER JOIN [Cards] ON [BC].[ParentBatchCardID] = [Cards].[ID]
+)
+SELECT ISNULL(STRING_AGG(CAST([ID] AS nvarchar(20)), ','), '') AS [BatchCardIDs], ISNULL(STRING_AGG(CAST([Depth] AS nvarchar(20)), ','), '') AS [Depths] FROM [Cards]
+GO
+
+-- Each line of a stocktake that has counts takes their total as its count.
+CREATE PROCEDURE [dbo].[SummariseCountLines] @StocktakeID bigint
+AS
+UPDATE [StocktakeLine] SET [CountQty] = (SELECT SUM([CountQty]) FROM [StocktakeLineCount] WHERE [StocktakeLineCount].[StocktakeLineID] = [StocktakeLine].[ID])
+WHERE [StocktakeID] = @StocktakeID AND EXISTS (SELECT 1 FROM [StocktakeLineCount] WHERE [StocktakeLineCount].[StocktakeLineID] = [StocktakeLine].[ID])
+GO
+
+-- A consignment delivered: its manifest lines not yet delivered or completed become Delivered
+-- (TRACKING_STATUS 6), and the consignment itself (CONSIGN_OPER_STATUS 5).
+CREATE PROCEDURE [dbo].[DeliverConsignment] @ConsignmentID bigint
+AS
+UPDATE [TMS_ManifestLine] SET [LineStatusID] = (SELECT [ID] FROM [Param] WHERE [Param] = 'TRACKING_STATUS' AND [NumField1] = 6), [LastMovementDate] = GETDATE()
+WHERE [ConsignmentID] = @ConsignmentID AND [LineStatusID] NOT IN (SELECT [ID] FROM [Param] WHERE [Param] = 'TRACKING_STATUS' AND [NumField1] IN (6, 7))
+UPDATE [TMS_Consignment] SET [PhysicalStatusID] = (SELECT [ID] FROM [Param] WHERE [Param] = 'CONSIGN_OPER_STATUS' AND [NumField1] = 5), [LastUpdated] = GETDATE()
+WHERE [ID] = @ConsignmentID
+GO
+
+-- A stock order that a handheld receipt starts: principal, warehouse, reference, the user,
+-- customer reference and instructions; entered (STOCK_ORDER_STATUS and STOCK_ORDER_FIN_STATUS 1,
+-- as clsCustomerOrder's transfer stock order starts). The caller reads its ID as the
+-- connection's identity.
+CREATE PROCEDURE [dbo].[InsertStockOrder] @PrincipalID bigint, @WarehouseID bigint, @Reference nvarchar(255), @UserID bigint, @CustomerReference nvarchar(255), @Instructions nvarchar(max)
+AS
+INSERT INTO [StockOrder] ([PrincipalID], [WarehouseID], [Reference], [EnteredByID], [LastUserID], [CustomerReference], [Instructions], [OrderDate], [DateEntered], [LastUpdated],
+                          [StatusID], [FinancialStatusID])
+VALUES (@PrincipalID, @WarehouseID, ISNULL(@Reference, ''), @UserID, @UserID, ISNULL(@CustomerReference, ''), ISNULL(@Instructions, ''), GETDATE(), GETDATE(), GETDATE(),
+        ISNULL((SELECT [ID] FROM [Param] WHERE [Param] = 'STOCK_ORDER_STATUS' AND [NumField1] = 1), 0), ISNULL((SELECT [ID] FROM [Param] WHERE [Param] = 'STOCK_ORDER_FIN_STATUS' AND [NumField1] = 1), 0))
+GO
+
+-- The consignment photos handheld devices sent, in the order they came.
+CREATE PROCEDURE [dbo].[PDA_ConsignmentPhotos_GetPhotoQueue]
+AS
+SELECT * FROM [PDA_ConsignmentPhotoQueue] ORDER BY [ID]
+GO
+
+-- A manifest's lines numbered 1, 2, .. (OrderPosition) by delivery run, drop sequence and code of
+-- the receiver, consignment number and item number, as clsTMS_Manifest.ResequenceManifestConsignments orders them.
+CREATE PROCEDURE [dbo].[ReorderManifestLinesDG] @ManifestID bigint
+AS
+UPDATE [TMS_ManifestLine] SET [LastMovementDate] = GETDATE(), [OrderPosition] = (
+    SELECT [Position] FROM (
+        SELECT [ML].[ID], ROW_NUMBER() OVER (ORDER BY ISNULL([REC].[DeliveryRunID], 0), ISNULL([REC].[DropSequence], 0), ISNULL([REC].[Code], ''),
+                                                      ISNULL([CN].[Consignment_Number], ''), ISNULL([CNIL].[ItemNo], 0), [ML].[ID]) AS [Position]
+        FROM [TMS_ManifestLine] AS [ML]
+        LEFT JOIN [TMS_CNItemLine] AS [CNIL] ON [CNIL].[ID] = [ML].[CNItemLineID]
+        LEFT JOIN [TMS_ConsignmentLine] AS [CNL] ON [CNL].[ID] = [CNIL].[ConsignmentLineID]
+        LEFT JOIN [TMS_Consignment] AS [CN] ON [CN].[ID] = [CNL].[ConsignmentID]
+        LEFT JOIN [SenderReceiver] AS [REC] ON [REC].[ID] = [CN].[ReceiverID]
+        WHERE [ML].[ManifestID] = @ManifestID) AS [Sequence]
+    WHERE [Sequence].[ID] = [TMS_ManifestLine].[ID])
+WHERE [ManifestID] = @ManifestID
+GO
+
+-- A new price range [@StartDate, @EndDate) of a pricing header (no end date: open) against the
+-- header's ranges already there (each in force from EffectiveDate up to, not on, EndDate), as
+-- clsPricing's multiple-range save calls them in this order: a range spanning the new one is
+-- split, its part after the new range copied with its quantity breaks; ranges running into the
+-- new one end at its start, ranges running out of it start at its end; ranges inside it go.
+CREATE FUNCTION [dbo].[Pricing_MultiRanges_Exist] (@PricingHeaderID bigint, @StartDate datetime, @EndDate datetime)
+RETURNS bigint
+AS
+BEGIN
+    RETURN ISNULL((SELECT TOP 1 [ID] FROM [PricingEffectiveDate] WHERE [PricingHeaderID] = @PricingHeaderID
+                   AND (@EndDate IS NULL OR [EffectiveDate] < @EndDate) AND ([EndDate] IS NULL OR [EndDate] > @StartDate) ORDER BY [ID]), 0)
+END
+GO
+
+CREATE PROCEDURE [dbo].[Pricing_MultiRanges_Create2ndRecordFromExisting] @PricingHeaderID bigint, @StartDate datetime, @EndDate datetime
+AS
+DECLARE @SpanningID bigint
+DECLARE @SecondID bigint
+SELECT @SpanningID = [ID] FROM [PricingEffectiveDate] WHERE [PricingHeaderID] = @PricingHeaderID AND @EndDate IS NOT NULL
+    AND [EffectiveDate] < @StartDate AND ([EndDate] IS NULL OR [EndDate] > @EndDate)
+IF @SpanningID IS NOT NULL
+BEGIN
+    INSERT INTO [PricingEffectiveDate] ([PricingHeaderID], [EffectiveDate], [EndDate], [ReviewDate], [FixedValue], [MinimumValue], [Active], [Notes], [CreatedByID], [DateCreated],
+                                        [UpdatedByID], [DateUpdated], [SupplierID], [ClaimAmount], [MaximumQtyTypeEnum], [MaximumQty], [Comments])
+    SELECT [PricingHeaderID], @EndDate, [EndDate], [ReviewDate], [FixedValue], [MinimumValue], [Active], [Notes], [CreatedByID], GETDATE(),
+           [UpdatedByID], GETDATE(), [SupplierID], [ClaimAmount], [MaximumQtyTypeEnum], [MaximumQty], [Comments]
+    FROM [PricingEffectiveDate] WHERE [ID] = @SpanningID
+    SET @SecondID = SCOPE_IDENTITY()
+    INSERT INTO [PricingQuantityBreak] ([PricingEffectiveDateID], [QtyFrom], [QtyTo], [FixedValue], [ValuePerUnit])
+    SELECT @SecondID, [QtyFrom], [QtyTo], [FixedValue], [ValuePerUnit] FROM [PricingQuantityBreak] WHERE [PricingEffectiveDateID] = @SpanningID
+END
+GO
+
+CREATE PROCEDURE [dbo].[Pricing_MultiRanges_UpdateExistingStartAndEndDate] @PricingHeaderID bigint, @StartDate datetime, @EndDate datetime
+AS
+UPDATE [PricingEffectiveDate] SET [EndDate] = @StartDate, [DateUpdated] = GETDATE()
+WHERE [PricingHeaderID] = @PricingHeaderID AND [EffectiveDate] < @StartDate AND ([EndDate] IS NULL OR [EndDate] > @StartDate)
+UPDATE [PricingEffectiveDate] SET [EffectiveDate] = @EndDate, [DateUpdated] = GETDATE()
+WHERE [PricingHeaderID] = @PricingHeaderID AND @EndDate IS NOT NULL AND [EffectiveDate] >= @StartDate AND [EffectiveDate] < @EndDate AND ([EndDate] IS NULL OR [EndDate] > @EndDate)
+GO
+
+CREATE PROCEDURE [dbo].[Pricing_MultiRanges_DeleteOverlaping] @PricingHeaderID bigint, @StartDate datetime, @EndDate datetime
+AS
+DELETE FROM [PricingQuantityBreak] WHERE [PricingEffectiveDateID] IN (SELECT [ID] FROM [PricingEffectiveDate] WHERE [PricingHeaderID] = @PricingHeaderID
+    AND [EffectiveDate] >= @StartDate AND (@EndDate IS NULL OR ([EndDate] IS NOT NULL AND [EndDate] <= @EndDate)))
+DELETE FROM [PricingEffectiveDate] WHERE [PricingHeaderID] = @PricingHeaderID
+    AND [EffectiveDate] >= @StartDate AND (@EndDate IS NULL OR ([EndDate] IS NOT NULL AND [EndDate] <= @EndDate))
+GO
+
+-- The answers a handheld gave to the receipt questions of a stock order, in their order.
+CREATE PROCEDURE [dbo].[GetServerStockOrderAnswers] @StockOrderID bigint
+AS
+SELECT * FROM [ServerStockOrderAnswer] WHERE [StockOrderID] = @StockOrderID ORDER BY [StockOrderLineID], [DisplayOrder], [ID]
+GO
+
+-- ---------------------------------------------------------------- A customer order picked on a handheld (the server's queue, clsServerQueue)
+-- The order's stock is committed per batch ([WMS_ProdWHBatch].[CommittedQty], the larger of its
+-- shipped and ordered stock quantity) and reserved per stock row ([WMS_ProdWHBatchBin].[ReservedQty],
+-- its shipped stock quantity): in each batch line's own row, or, once picked to the order's
+-- dispatch bin, in that bin's row of the same stock; as clsCustomerOrderBatchDetail's
+-- GetSQL_RollbackCommitmentsBatch / GetSQL_ReApplyCommitmentsBatch / GetSQL_RollbackReservations
+-- take them off and put them back. Quantities in stock units are the line's unit times its
+-- [ProdAltUOM].[ConversionQty].
+
+-- The order's commitments and reservations taken off, before its batch lines are saved again.
+CREATE PROCEDURE [dbo].[RollbackCustOrder] @CustomerOrderID bigint
+AS
+DECLARE @WasPicked int
+DECLARE @DispatchBinID bigint
+SELECT @WasPicked = ISNULL([WasPicked], 0) FROM [CustomerOrder] WHERE [ID] = @CustomerOrderID
+SELECT @DispatchBinID = ISNULL([DispatchBinID], 0) FROM [CustomerOrder] WHERE [ID] = @CustomerOrderID
+UPDATE [WMS_ProdWHBatch] SET [CommittedQty] = [CommittedQty] - [Lines].[SOHQuantity]
+FROM [WMS_ProdWHBatch] INNER JOIN (
+    SELECT SUM(CASE WHEN [D].[SOHQtyShipped] > [D].[SOHQtyOrdered] THEN [D].[SOHQtyShipped] ELSE [D].[SOHQtyOrdered] END) AS [SOHQuantity],
+           CASE WHEN [Batch].[ID] IS NOT NULL THEN [Batch].[ID] ELSE [D].[SerialBatchID] END AS [BatchID]
+    FROM [CustomerOrderBatchDetail] AS [D]
+    LEFT JOIN [WMS_ProdWHBatchBin] AS [Bin] ON [Bin].[ID] = [D].[ProdWHBatchBinID]
+    LEFT JOIN [WMS_ProdWHBatch] AS [Batch] ON [Batch].[ProductID] = [Bin].[ProductID] AND [Batch].[PrincipalID] = [Bin].[PrincipalID] AND [Batch].[WarehouseID] = [Bin].[WarehouseID]
+        AND [Batch].[Serial_Batch] = [Bin].[Serial_Batch] AND [Batch].[GradeID] = [Bin].[GradeID]
+        AND ([Batch].[UseByDate] = [Bin].[UseByDate] OR ([Batch].[UseByDate] IS NULL AND [Bin].[UseByDate] IS NULL))
+        AND ([Batch].[MfgDate] = [Bin].[MfgDate] OR ([Batch].[MfgDate] IS NULL AND [Bin].[MfgDate] IS NULL))
+    WHERE [D].[CustomerOrderID] = @CustomerOrderID
+    GROUP BY [D].[SerialBatchID], [Batch].[ID]) AS [Lines] ON [Lines].[BatchID] = [WMS_ProdWHBatch].[ID]
+IF @WasPicked = 1 AND @DispatchBinID > 0
+    UPDATE [WMS_ProdWHBatchBin] SET [ReservedQty] = [ReservedQty] - [Lines].[SOHQuantity]
+    FROM [WMS_ProdWHBatchBin] INNER JOIN (
+        SELECT SUM([D].[SOHQtyShipped]) AS [SOHQuantity], [Bin].[ProductID], [Bin].[Serial_Batch], [Bin].[GradeID], [Bin].[UseByDate], [Bin].[MfgDate], [Bin].[StockNotesID]
+        FROM [CustomerOrderBatchDetail] AS [D] INNER JOIN [WMS_ProdWHBatchBin] AS [Bin] ON [Bin].[ID] = [D].[ProdWHBatchBinID]
+        WHERE [D].[CustomerOrderID] = @CustomerOrderID
+        GROUP BY [Bin].[ProductID], [Bin].[Serial_Batch], [Bin].[GradeID], [Bin].[UseByDate], [Bin].[MfgDate], [Bin].[StockNotesID]) AS [Lines]
+    ON [Lines].[ProductID] = [WMS_ProdWHBatchBin].[ProductID] AND [Lines].[Serial_Batch] = [WMS_ProdWHBatchBin].[Serial_Batch] AND [Lines].[GradeID] = [WMS_ProdWHBatchBin].[GradeID]
+        AND ([Lines].[UseByDate] = [WMS_ProdWHBatchBin].[UseByDate] OR ([Lines].[UseByDate] IS NULL AND [WMS_ProdWHBatchBin].[UseByDate] IS NULL))
+        AND ([Lines].[MfgDate] = [WMS_ProdWHBatchBin].[MfgDate] OR ([Lines].[MfgDate] IS NULL AND [WMS_ProdWHBatchBin].[MfgDate] IS NULL))
+        AND [Lines].[StockNotesID] = [WMS_ProdWHBatchBin].[StockNotesID]
+    WHERE [WMS_ProdWHBatchBin].[BinLocationID] = @DispatchBinID AND [WMS_ProdWHBatchBin].[BinLocationID] <> -99
+ELSE
+    UPDATE [WMS_ProdWHBatchBin] SET [ReservedQty] = [ReservedQty] - [Lines].[SOHQuantity]
+    FROM [WMS_ProdWHBatchBin] INNER JOIN (
+        SELECT SUM([SOHQtyShipped]) AS [SOHQuantity], [ProdWHBatchBinID] FROM [CustomerOrderBatchDetail]
+        WHERE [CustomerOrderID] = @CustomerOrderID AND [ProdWHBatchBinID] > 0 GROUP BY [ProdWHBatchBinID]) AS [Lines] ON [Lines].[ProdWHBatchBinID] = [WMS_ProdWHBatchBin].[ID]
+    WHERE [WMS_ProdWHBatchBin].[BinLocationID] <> -99
+GO
+
+-- The order's commitments put back from its batch lines as they now stand.
+CREATE PROCEDURE [dbo].[UpdateCustOrdCommitments] @CustomerOrderID bigint
+AS
+UPDATE [WMS_ProdWHBatch] SET [CommittedQty] = [CommittedQty] + [Lines].[SOHQuantity]
+FROM [WMS_ProdWHBatch] INNER JOIN (
+    SELECT SUM(CASE WHEN [D].[SOHQtyShipped] > [D].[SOHQtyOrdered] THEN [D].[SOHQtyShipped] ELSE [D].[SOHQtyOrdered] END) AS [SOHQuantity],
+           CASE WHEN [Batch].[ID] IS NOT NULL THEN [Batch].[ID] ELSE [D].[SerialBatchID] END AS [BatchID]
+    FROM [CustomerOrderBatchDetail] AS [D]
+    LEFT JOIN [WMS_ProdWHBatchBin] AS [Bin] ON [Bin].[ID] = [D].[ProdWHBatchBinID]
+    LEFT JOIN [WMS_ProdWHBatch] AS [Batch] ON [Batch].[ProductID] = [Bin].[ProductID] AND [Batch].[PrincipalID] = [Bin].[PrincipalID] AND [Batch].[WarehouseID] = [Bin].[WarehouseID]
+        AND [Batch].[Serial_Batch] = [Bin].[Serial_Batch] AND [Batch].[GradeID] = [Bin].[GradeID]
+        AND ([Batch].[UseByDate] = [Bin].[UseByDate] OR ([Batch].[UseByDate] IS NULL AND [Bin].[UseByDate] IS NULL))
+        AND ([Batch].[MfgDate] = [Bin].[MfgDate] OR ([Batch].[MfgDate] IS NULL AND [Bin].[MfgDate] IS NULL))
+    WHERE [D].[CustomerOrderID] = @CustomerOrderID
+    GROUP BY [D].[SerialBatchID], [Batch].[ID]) AS [Lines] ON [Lines].[BatchID] = [WMS_ProdWHBatch].[ID]
+GO
+
+-- One picked batch line of the order, in the arguments' order (clsServerQueue): its stock row
+-- (the order's principal and warehouse, the bin, batch, grade, dates and stock notes), quantities
+-- in the line's unit and in stock units; an unpicked line of the same batch and grade gives way
+-- to it. The order line's shipped quantity adds it.
+CREATE PROCEDURE [dbo].[SaveCustOrdBatchLine] @CustomerOrderID bigint, @CustomerOrderLineID bigint, @SerialBatch nvarchar(255), @QtyOrdered decimal(18,6),
+    @QtyShipped decimal(18,6), @QtyPicked decimal(18,6), @PickedFlag int, @BinLocationID bigint, @GradeID bigint, @UseByDate datetime, @MfgDate datetime,
+    @PackageID bigint, @ScannedFlag int, @PickUOMPickedQty decimal(18,6), @PickUOMShippedQty decimal(18,6), @PickProdAltUOMID bigint, @ProductID bigint,
+    @NotesID bigint = 0, @StockNotes nvarchar(max) = NULL, @LabelPrintCount int = 0
+AS
+DECLARE @PrincipalID bigint
+DECLARE @WarehouseID bigint
+DECLARE @Conversion float
+DECLARE @BatchBinID bigint
+DECLARE @BatchID bigint
+SELECT @PrincipalID = [PrincipalID] FROM [CustomerOrder] WHERE [ID] = @CustomerOrderID
+SELECT @WarehouseID = [WarehouseID] FROM [CustomerOrder] WHERE [ID] = @CustomerOrderID
+IF ISNULL(@ProductID, 0) = 0
+    SELECT @ProductID = [ProductID] FROM [CustomerOrderLine] WHERE [ID] = @CustomerOrderLineID
+SET @Conversion = ISNULL((SELECT [ProdAltUOM].[ConversionQty] FROM [CustomerOrderLine] INNER JOIN [ProdAltUOM] ON [ProdAltUOM].[ID] = [CustomerOrderLine].[ProductUOMID]
+                          WHERE [CustomerOrderLine].[ID] = @CustomerOrderLineID AND [ProdAltUOM].[ConversionQty] <> 0), 1)
+SELECT @BatchBinID = [ID] FROM [WMS_ProdWHBatchBin] WHERE [PrincipalID] = @PrincipalID AND [ProductID] = @ProductID AND [WarehouseID] = @WarehouseID
+    AND [BinLocationID] = @BinLocationID AND [Serial_Batch] = ISNULL(@SerialBatch, '') AND [GradeID] = ISNULL(@GradeID, 0) AND [StockNotesID] = ISNULL(@NotesID, 0)
+    AND ([UseByDate] = @UseByDate OR ([UseByDate] IS NULL AND @UseByDate IS NULL)) AND ([MfgDate] = @MfgDate OR ([MfgDate] IS NULL AND @MfgDate IS NULL))
+SELECT @BatchID = [ID] FROM [WMS_ProdWHBatch] WHERE [PrincipalID] = @PrincipalID AND [ProductID] = @ProductID AND [WarehouseID] = @WarehouseID
+    AND [Serial_Batch] = ISNULL(@SerialBatch, '') AND [GradeID] = ISNULL(@GradeID, 0)
+    AND ([UseByDate] = @UseByDate OR ([UseByDate] IS NULL AND @UseByDate IS NULL)) AND ([MfgDate] = @MfgDate OR ([MfgDate] IS NULL AND @MfgDate IS NULL))
+DELETE FROM [CustomerOrderBatchDetail] WHERE [CustomerOrderLineID] = @CustomerOrderLineID AND [QtyShipped] = 0 AND [QtyPicked] = 0
+    AND [SerialBatch] = ISNULL(@SerialBatch, '') AND [GradeID] = ISNULL(@GradeID, 0)
+INSERT INTO [CustomerOrderBatchDetail] ([CustomerOrderID], [CustomerOrderLineID], [ProductID], [ProdWHBatchBinID], [SerialBatchID], [SerialBatch], [GradeID], [UseByDate], [MfgDate],
+    [QtyOrdered], [QtyPicked], [QtyShipped], [SOHQtyOrdered], [SOHQtyShipped], [PackageID], [PickedFlag], [ScannedFlag], [PickProdAltUOMID], [PickUOMPickedQty], [PickUOMShippedQty])
+VALUES (@CustomerOrderID, @CustomerOrderLineID, @ProductID, ISNULL(@BatchBinID, 0), ISNULL(@BatchID, 0), ISNULL(@SerialBatch, ''), ISNULL(@GradeID, 0), @UseByDate, @MfgDate,
+    @QtyOrdered, @QtyPicked, @QtyShipped, @QtyOrdered * @Conversion, @QtyShipped * @Conversion, ISNULL(@PackageID, 0), ISNULL(@PickedFlag, 0), ISNULL(@ScannedFlag, 0),
+    ISNULL(@PickProdAltUOMID, 0), ISNULL(@PickUOMPickedQty, 0), ISNULL(@PickUOMShippedQty, 0))
+UPDATE [CustomerOrderLine] SET [QtyShipped] = [QtyShipped] + @QtyShipped WHERE [ID] = @CustomerOrderLineID
+GO
+
+-- Stock a handheld picked from another bin than the one it stood in: @Qty (the line's unit) of the
+-- batch moved from its row in @FromBinLocationID to its row in @ToBinLocationID (made when the bin
+-- holds none), with the two movement transactions (StockTransType.STOCKMOVEMENT, 3).
+CREATE PROCEDURE [dbo].[PickCustOrderkMoveStock] @CustomerOrderLineID bigint, @FromBinLocationID bigint, @Qty decimal(18,6), @SerialBatch nvarchar(255), @GradeID bigint,
+    @UseByDate datetime, @MfgDate datetime, @ToBinLocationID bigint, @UserID bigint, @ProductID bigint = 0
+AS
+DECLARE @CustomerOrderID bigint
+DECLARE @FromID bigint
+DECLARE @ToID bigint
+DECLARE @Conversion float
+DECLARE @SOHQty decimal(18,6)
+SELECT @CustomerOrderID = [CustomerOrderID] FROM [CustomerOrderLine] WHERE [ID] = @CustomerOrderLineID
+IF ISNULL(@ProductID, 0) = 0
+    SELECT @ProductID = [ProductID] FROM [CustomerOrderLine] WHERE [ID] = @CustomerOrderLineID
+SET @Conversion = ISNULL((SELECT [ProdAltUOM].[ConversionQty] FROM [CustomerOrderLine] INNER JOIN [ProdAltUOM] ON [ProdAltUOM].[ID] = [CustomerOrderLine].[ProductUOMID]
+                          WHERE [CustomerOrderLine].[ID] = @CustomerOrderLineID AND [ProdAltUOM].[ConversionQty] <> 0), 1)
+SET @SOHQty = @Qty * @Conversion
+SELECT @FromID = MIN([Bin].[ID]) FROM [WMS_ProdWHBatchBin] AS [Bin] INNER JOIN [CustomerOrder] AS [CO] ON [CO].[ID] = @CustomerOrderID
+WHERE [Bin].[PrincipalID] = [CO].[PrincipalID] AND [Bin].[WarehouseID] = [CO].[WarehouseID] AND [Bin].[ProductID] = @ProductID AND [Bin].[BinLocationID] = @FromBinLocationID
+    AND [Bin].[Serial_Batch] = ISNULL(@SerialBatch, '') AND [Bin].[GradeID] = ISNULL(@GradeID, 0)
+    AND ([Bin].[UseByDate] = @UseByDate OR ([Bin].[UseByDate] IS NULL AND @UseByDate IS NULL)) AND ([Bin].[MfgDate] = @MfgDate OR ([Bin].[MfgDate] IS NULL AND @MfgDate IS NULL))
+IF NOT EXISTS (SELECT 1 FROM [WMS_ProdWHBatchBin] AS [Bin] INNER JOIN [WMS_ProdWHBatchBin] AS [Source] ON [Source].[ID] = @FromID
+               WHERE [Bin].[BinLocationID] = @ToBinLocationID AND [Bin].[PrincipalID] = [Source].[PrincipalID] AND [Bin].[WarehouseID] = [Source].[WarehouseID]
+                 AND [Bin].[ProductID] = [Source].[ProductID] AND [Bin].[Serial_Batch] = [Source].[Serial_Batch] AND [Bin].[GradeID] = [Source].[GradeID] AND [Bin].[StockNotesID] = [Source].[StockNotesID]
+                 AND ([Bin].[UseByDate] = [Source].[UseByDate] OR ([Bin].[UseByDate] IS NULL AND [Source].[UseByDate] IS NULL))
+                 AND ([Bin].[MfgDate] = [Source].[MfgDate] OR ([Bin].[MfgDate] IS NULL AND [Source].[MfgDate] IS NULL)))
+    INSERT INTO [WMS_ProdWHBatchBin] ([PrincipalID], [ProductID], [WarehouseID], [BinLocationID], [GradeID], [Serial_Batch], [UseByDate], [MfgDate], [StockNotesID])
+    SELECT [PrincipalID], [ProductID], [WarehouseID], @ToBinLocationID, [GradeID], [Serial_Batch], [UseByDate], [MfgDate], [StockNotesID] FROM [WMS_ProdWHBatchBin] WHERE [ID] = @FromID
+SELECT @ToID = MIN([Bin].[ID]) FROM [WMS_ProdWHBatchBin] AS [Bin] INNER JOIN [WMS_ProdWHBatchBin] AS [Source] ON [Source].[ID] = @FromID
+WHERE [Bin].[BinLocationID] = @ToBinLocationID AND [Bin].[PrincipalID] = [Source].[PrincipalID] AND [Bin].[WarehouseID] = [Source].[WarehouseID]
+    AND [Bin].[ProductID] = [Source].[ProductID] AND [Bin].[Serial_Batch] = [Source].[Serial_Batch] AND [Bin].[GradeID] = [Source].[GradeID] AND [Bin].[StockNotesID] = [Source].[StockNotesID]
+    AND ([Bin].[UseByDate] = [Source].[UseByDate] OR ([Bin].[UseByDate] IS NULL AND [Source].[UseByDate] IS NULL))
+    AND ([Bin].[MfgDate] = [Source].[MfgDate] OR ([Bin].[MfgDate] IS NULL AND [Source].[MfgDate] IS NULL))
+UPDATE [WMS_ProdWHBatchBin] SET [SOHQty] = [SOHQty] - @SOHQty, [LastMovement] = GETDATE() WHERE [ID] = @FromID
+UPDATE [WMS_ProdWHBatchBin] SET [SOHQty] = [SOHQty] + @SOHQty, [LastMovement] = GETDATE() WHERE [ID] = @ToID
+INSERT INTO [WMS_StockTransaction] ([PrincipalID], [ProductID], [WarehouseID], [BinLocationID], [Serial_Batch], [GradeID], [Qty], [TransactionQty], [TransactionDate], [TransactionType],
+    [DocumentDate], [ReferenceID], [ReferenceDetailLineID], [Reference], [UserID], [UOMID], [UseByDate], [MfgDate], [StockNotesID])
+SELECT [Bin].[PrincipalID], [Bin].[ProductID], [Bin].[WarehouseID], [Bin].[BinLocationID], [Bin].[Serial_Batch], [Bin].[GradeID],
+    CASE WHEN [Bin].[ID] = @FromID THEN -@SOHQty ELSE @SOHQty END, CASE WHEN [Bin].[ID] = @FromID THEN -@Qty ELSE @Qty END, GETDATE(), 3,
+    GETDATE(), @CustomerOrderID, @CustomerOrderLineID, [CO].[OrderNo], @UserID, [COL].[ProductUOMID], [Bin].[UseByDate], [Bin].[MfgDate], [Bin].[StockNotesID]
+FROM [WMS_ProdWHBatchBin] AS [Bin] INNER JOIN [CustomerOrderLine] AS [COL] ON [COL].[ID] = @CustomerOrderLineID INNER JOIN [CustomerOrder] AS [CO] ON [CO].[ID] = @CustomerOrderID
+WHERE [Bin].[ID] IN (@FromID, @ToID)
+GO
+
+-- The order picked: the stock of its batch lines moved from their rows into the order's dispatch
+-- bin (rows made there when missing, with the movement transactions) and reserved there, or, with
+-- no dispatch bin, reserved in their own rows; the order marked picked by the user. The last
+-- argument (the queue always passes 0) is not used: no caller says what it stands for.
+CREATE PROCEDURE [dbo].[PickCustOrder] @CustomerOrderID bigint, @UserID bigint, @Option int = 0
+AS
+DECLARE @DispatchBinID bigint
+SELECT @DispatchBinID = ISNULL([DispatchBinID], 0) FROM [CustomerOrder] WHERE [ID] = @CustomerOrderID
+IF @DispatchBinID > 0
+BEGIN
+    INSERT INTO [WMS_ProdWHBatchBin] ([PrincipalID], [ProductID], [WarehouseID], [BinLocationID], [GradeID], [Serial_Batch], [UseByDate], [MfgDate], [StockNotesID])
+    SELECT DISTINCT [Bin].[PrincipalID], [Bin].[ProductID], [Bin].[WarehouseID], @DispatchBinID, [Bin].[GradeID], [Bin].[Serial_Batch], [Bin].[UseByDate], [Bin].[MfgDate], [Bin].[StockNotesID]
+    FROM [CustomerOrderBatchDetail] AS [D] INNER JOIN [WMS_ProdWHBatchBin] AS [Bin] ON [Bin].[ID] = [D].[ProdWHBatchBinID]
+    WHERE [D].[CustomerOrderID] = @CustomerOrderID AND [D].[SOHQtyShipped] <> 0 AND NOT EXISTS (
+        SELECT 1 FROM [WMS_ProdWHBatchBin] AS [Dsp] WHERE [Dsp].[BinLocationID] = @DispatchBinID AND [Dsp].[PrincipalID] = [Bin].[PrincipalID] AND [Dsp].[WarehouseID] = [Bin].[WarehouseID]
+            AND [Dsp].[ProductID] = [Bin].[ProductID] AND [Dsp].[Serial_Batch] = [Bin].[Serial_Batch] AND [Dsp].[GradeID] = [Bin].[GradeID] AND [Dsp].[StockNotesID] = [Bin].[StockNotesID]
+            AND ([Dsp].[UseByDate] = [Bin].[UseByDate] OR ([Dsp].[UseByDate] IS NULL AND [Bin].[UseByDate] IS NULL))
+            AND ([Dsp].[MfgDate] = [Bin].[MfgDate] OR ([Dsp].[MfgDate] IS NULL AND [Bin].[MfgDate] IS NULL)))
+    INSERT INTO [WMS_StockTransaction] ([PrincipalID], [ProductID], [WarehouseID], [BinLocationID], [Serial_Batch], [GradeID], [Qty], [TransactionQty], [TransactionDate], [TransactionType],
+        [DocumentDate], [ReferenceID], [ReferenceDetailLineID], [Reference], [UserID], [UOMID], [UseByDate], [MfgDate], [StockNotesID], [PackageID])
+    SELECT [Bin].[PrincipalID], [Bin].[ProductID], [Bin].[WarehouseID], [Moves].[BinLocationID], [Bin].[Serial_Batch], [Bin].[GradeID], [Moves].[Sign] * [D].[SOHQtyShipped],
+        [Moves].[Sign] * [D].[QtyShipped], GETDATE(), 3, GETDATE(), @CustomerOrderID, [D].[CustomerOrderLineID], [CO].[OrderNo], @UserID, [COL].[ProductUOMID],
+        [Bin].[UseByDate], [Bin].[MfgDate], [Bin].[StockNotesID], [D].[PackageID]
+    FROM [CustomerOrderBatchDetail] AS [D] INNER JOIN [WMS_ProdWHBatchBin] AS [Bin] ON [Bin].[ID] = [D].[ProdWHBatchBinID]
+    INNER JOIN [CustomerOrder] AS [CO] ON [CO].[ID] = [D].[CustomerOrderID] INNER JOIN [CustomerOrderLine] AS [COL] ON [COL].[ID] = [D].[CustomerOrderLineID]
+    INNER JOIN (SELECT -1 AS [Sign], [ID], [BinLocationID] FROM [WMS_ProdWHBatchBin] UNION ALL SELECT 1, [ID], @DispatchBinID FROM [WMS_ProdWHBatchBin]) AS [Moves] ON [Moves].[ID] = [Bin].[ID]
+    WHERE [D].[CustomerOrderID] = @CustomerOrderID AND [D].[SOHQtyShipped] <> 0 AND [Bin].[BinLocationID] <> @DispatchBinID
+    UPDATE [WMS_ProdWHBatchBin] SET [SOHQty] = [SOHQty] - [Lines].[SOHQuantity], [LastMovement] = GETDATE()
+    FROM [WMS_ProdWHBatchBin] INNER JOIN (
+        SELECT SUM([SOHQtyShipped]) AS [SOHQuantity], [ProdWHBatchBinID] FROM [CustomerOrderBatchDetail]
+        WHERE [CustomerOrderID] = @CustomerOrderID GROUP BY [ProdWHBatchBinID]) AS [Lines] ON [Lines].[ProdWHBatchBinID] = [WMS_ProdWHBatchBin].[ID]
+    WHERE [WMS_ProdWHBatchBin].[BinLocationID] <> @DispatchBinID
+    UPDATE [WMS_ProdWHBatchBin] SET [SOHQty] = [SOHQty] + [Lines].[MovedQuantity], [ReservedQty] = [ReservedQty] + [Lines].[SOHQuantity], [LastMovement] = GETDATE()
+    FROM [WMS_ProdWHBatchBin] INNER JOIN (
+        SELECT SUM([D].[SOHQtyShipped]) AS [SOHQuantity], SUM(CASE WHEN [Bin].[BinLocationID] <> @DispatchBinID THEN [D].[SOHQtyShipped] ELSE 0 END) AS [MovedQuantity],
+               [Bin].[PrincipalID], [Bin].[WarehouseID], [Bin].[ProductID], [Bin].[Serial_Batch], [Bin].[GradeID], [Bin].[UseByDate], [Bin].[MfgDate], [Bin].[StockNotesID]
+        FROM [CustomerOrderBatchDetail] AS [D] INNER JOIN [WMS_ProdWHBatchBin] AS [Bin] ON [Bin].[ID] = [D].[ProdWHBatchBinID]
+        WHERE [D].[CustomerOrderID] = @CustomerOrderID
+        GROUP BY [Bin].[PrincipalID], [Bin].[WarehouseID], [Bin].[ProductID], [Bin].[Serial_Batch], [Bin].[GradeID], [Bin].[UseByDate], [Bin].[MfgDate], [Bin].[StockNotesID]) AS [Lines]
+    ON [Lines].[PrincipalID] = [WMS_ProdWHBatchBin].[PrincipalID] AND [Lines].[WarehouseID] = [WMS_ProdWHBatchBin].[WarehouseID] AND [Lines].[ProductID] = [WMS_ProdWHBatchBin].[ProductID]
+        AND [Lines].[Serial_Batch] = [WMS_ProdWHBatchBin].[Serial_Batch] AND [Lines].[GradeID] = [WMS_ProdWHBatchBin].[GradeID] AND [Lines].[StockNotesID] = [WMS_ProdWHBatchBin].[StockNotesID]
+        AND ([Lines].[UseByDate] = [WMS_ProdWHBatchBin].[UseByDate] OR ([Lines].[UseByDate] IS NULL AND [WMS_ProdWHBatchBin].[UseByDate] IS NULL))
+        AND ([Lines].[MfgDate] = [WMS_ProdWHBatchBin].[MfgDate] OR ([Lines].[MfgDate] IS NULL AND [WMS_ProdWHBatchBin].[MfgDate] IS NULL))
+    WHERE [WMS_ProdWHBatchBin].[BinLocationID] = @DispatchBinID
+END
+ELSE
+    UPDATE [WMS_ProdWHBatchBin] SET [ReservedQty] = [ReservedQty] + [Lines].[SOHQuantity]
+    FROM [WMS_ProdWHBatchBin] INNER JOIN (
+        SELECT SUM([SOHQtyShipped]) AS [SOHQuantity], [ProdWHBatchBinID] FROM [CustomerOrderBatchDetail]
+        WHERE [CustomerOrderID] = @CustomerOrderID AND [ProdWHBatchBinID] > 0 GROUP BY [ProdWHBatchBinID]) AS [Lines] ON [Lines].[ProdWHBatchBinID] = [WMS_ProdWHBatchBin].[ID]
+    WHERE [WMS_ProdWHBatchBin].[BinLocationID] <> -99
+UPDATE [CustomerOrder] SET [WasPicked] = 1, [PickedByUserID] = @UserID, [LastUpdated] = GETDATE() WHERE [ID] = @CustomerOrderID
+GO
