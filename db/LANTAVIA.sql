@@ -66,6 +66,10 @@ CREATE TABLE [Param] (
     [TextField7] nvarchar(255) NULL, [TextField8] nvarchar(255) NULL, [TextField9] nvarchar(255) NULL,
     [TextField10] nvarchar(255) NULL, [TextField11] nvarchar(255) NULL, [TextField12] nvarchar(255) NULL,
     [TextField13] nvarchar(255) NULL, [TextField14] nvarchar(255) NULL, [TextField15] nvarchar(255) NULL,
+    [TextField21] nvarchar(255) NULL,
+    [RowBackColour] nvarchar(50) NULL,
+    [GUID] uniqueidentifier NULL,
+    [UpdateDateTimeOffset] datetimeoffset NULL,
     [DateField1] datetime NULL, [DateField2] datetime NULL, [DateField3] datetime NULL,
     [DateField4] datetime NULL, [DateField5] datetime NULL,
     [Active] int NOT NULL DEFAULT 1,
@@ -896,6 +900,7 @@ CREATE TABLE [MFG_WorkCentre] (
     [DirectHour] decimal(18,6) NOT NULL DEFAULT 0,
     [OverheadPerc] decimal(18,6) NOT NULL DEFAULT 0,
     [Offsite] int NOT NULL DEFAULT 0,
+    [ReportSequence] int NOT NULL DEFAULT 0,
     [IsAutoComplete] int NOT NULL DEFAULT 0,
     [Active] int NOT NULL DEFAULT 1
 )
@@ -1248,6 +1253,22 @@ CREATE TABLE [TMS_VehicleType] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [Code] nvarchar(255) NULL,
     [Description] nvarchar(255) NULL,
+    [Tyres] int NOT NULL DEFAULT 0,
+    [Spares] int NOT NULL DEFAULT 0,
+    [KGCapacity] float NOT NULL DEFAULT 0,
+    [CubicCapacity] float NOT NULL DEFAULT 0,
+    [ContainerCapacity] float NOT NULL DEFAULT 0,
+    [PreTripQuestionSetID] bigint NOT NULL DEFAULT 0,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [AverageDistance] float NOT NULL DEFAULT 0,
+    [CasualFlag] int NOT NULL DEFAULT 0,
+    [CategoryID] bigint NOT NULL DEFAULT 0,
+    [ManifestStartQuSetID] bigint NOT NULL DEFAULT 0,
+    [ManifestCompleteQuSetID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
     [PrimeMoverFlag] int NOT NULL DEFAULT 0
 )
 GO
@@ -1338,6 +1359,8 @@ CREATE TABLE [PurchaseCredit] (
     [ConsignmentRef] nvarchar(255) NULL,
     [CustomerID] bigint NOT NULL DEFAULT 0,
     [SupplierID] bigint NOT NULL DEFAULT 0,
+    [InvoiceID] bigint NOT NULL DEFAULT 0,
+    [FinancialStatusID] bigint NOT NULL DEFAULT 0,
     [ReceiverAddressID] bigint NOT NULL DEFAULT 0
 )
 GO
@@ -1707,6 +1730,8 @@ CREATE TABLE [Creditor] (
     [PostalAddressID] bigint NOT NULL DEFAULT 0,
     [OperationalAddressID] bigint NOT NULL DEFAULT 0,
     [TermsID] bigint NOT NULL DEFAULT 0,
+    [PaymentTypeID] bigint NOT NULL DEFAULT 0,
+    [CreditorGroupID] bigint NOT NULL DEFAULT 0,
     [CurrentBalance] decimal(18,6) NOT NULL DEFAULT 0
 )
 GO
@@ -1852,6 +1877,7 @@ CREATE TABLE [FMS_DistributionDetail] (
     [GL_LocationID] bigint NOT NULL DEFAULT 0,
     [Amount] decimal(18,6) NOT NULL DEFAULT 0,
     [ExchangeRate] float NOT NULL DEFAULT 0,
+    [JournalLineID] bigint NOT NULL DEFAULT 0,
     [CurrencyID] bigint NOT NULL DEFAULT 0
 )
 GO
@@ -1915,6 +1941,7 @@ GO
 CREATE TABLE [FMS_Account] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [AccountNo] nvarchar(255) NULL,
+    [RequiresApproval] int NOT NULL DEFAULT 0,
     [AccountName] nvarchar(255) NULL
 )
 GO
@@ -2373,6 +2400,7 @@ CREATE TABLE [VALLATRO_ProcedureFinProduct] (
     [ProcedureID] bigint NOT NULL DEFAULT 0,
     [ProductID] bigint NOT NULL DEFAULT 0,
     [UnitsPerHour] decimal(18,6) NOT NULL DEFAULT 0,
+    [UnitsPerShift] decimal(18,6) NOT NULL DEFAULT 0,
     [NumberOfPersons] decimal(18,6) NOT NULL DEFAULT 0,
     [OverheadHours] decimal(18,6) NOT NULL DEFAULT 0,
     [LabourHours] decimal(18,6) NOT NULL DEFAULT 0
@@ -3229,6 +3257,8 @@ CREATE TABLE [TMS_Consignment] (
     [PickupAttempts] int NOT NULL DEFAULT 0,
     [PODImageFilename] nvarchar(255) NOT NULL DEFAULT '',
     [LabelPrintCount] int NOT NULL DEFAULT 0,
+    [PickupReportedFlag] int NOT NULL DEFAULT 0,
+    [DeliveryReportedFlag] int NOT NULL DEFAULT 0,
     [DestinationDeliveredDate] datetime NULL
 )
 GO
@@ -3437,6 +3467,7 @@ CREATE TABLE [TMS_ConsignmentPlanning] (
     [OutActualFlag] int NOT NULL DEFAULT 0,
     [LastMovementDate] datetime NULL,
     [InProposedFlag] int NOT NULL DEFAULT 0,
+    [RemovedFromActiveManifestFlag] int NOT NULL DEFAULT 0,
     [ActualArrivalTime] datetime NULL
 )
 GO
@@ -3504,6 +3535,12 @@ GO
 CREATE TABLE [TMS_ManifestFleet] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [FleetID] bigint NOT NULL DEFAULT 0,
+    [Weight] decimal(18,6) NOT NULL DEFAULT 0,
+    [Cubic] decimal(18,6) NOT NULL DEFAULT 0,
+    [Items] decimal(18,6) NOT NULL DEFAULT 0,
+    [Pallets] decimal(18,6) NOT NULL DEFAULT 0,
+    [PalletSpaces] decimal(18,6) NOT NULL DEFAULT 0,
+    [Consignments] int NOT NULL DEFAULT 0,
     [ManifestID] bigint NOT NULL DEFAULT 0
 )
 GO
@@ -3596,6 +3633,8 @@ CREATE TABLE [TMS_Manifest] (
     [LastActivity] datetime NULL,
     [PDAUserCount] int NOT NULL DEFAULT 0,
     [UserDef1] nvarchar(255) NOT NULL DEFAULT '',
+    [TotalRevenueUpdated] datetime NULL,
+    [PickListPrintCount] int NOT NULL DEFAULT 0,
     [UserDef2] nvarchar(255) NOT NULL DEFAULT ''
 )
 GO
@@ -3758,13 +3797,15 @@ GO
 
 CREATE TABLE [TMS_ConsignmentPallet] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [PODID] bigint NOT NULL DEFAULT 0,
     [ConsignmentID] bigint NOT NULL DEFAULT 0,
     [PalletCompanyID] bigint NOT NULL DEFAULT 0,
     [QtyIn] decimal(18,6) NOT NULL DEFAULT 0,
     [QtyOut] decimal(18,6) NOT NULL DEFAULT 0,
     [PalletTransferNo] nvarchar(255) NOT NULL DEFAULT '',
-    [QtyExchange] decimal(18,6) NOT NULL DEFAULT 0
+    [QtyExchange] decimal(18,6) NOT NULL DEFAULT 0,
+    [IsManuallyCompleted] int NOT NULL DEFAULT 0,
+    [PODID] bigint NOT NULL DEFAULT 0,
+    [IsOnPOD] int NOT NULL DEFAULT 0
 )
 GO
 
@@ -3859,6 +3900,1990 @@ CREATE TABLE [AreaToAreaCustomer] (
 )
 GO
 
+-- Transport: the PDA queues (deliveries, pickups, manifests, pallets, photos, locations), POD and POP,
+-- delivery runs, transport packages, consignment and manifest templates, GPS, driver and
+-- subcontractor pay, pre-delivery confirmations, odometers, post codes and areas.
+CREATE TABLE [BarcodeScanLog] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Barcode] nvarchar(255) NOT NULL DEFAULT '',
+    [ScanDate] datetime NULL,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [DepotID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [ScanActionID] bigint NOT NULL DEFAULT 0,
+    [ManifestQueueID] bigint NOT NULL DEFAULT 0,
+    [DepotDockLocationID] bigint NOT NULL DEFAULT 0,
+    [ScanQuantity] decimal(18,6) NOT NULL DEFAULT 0,
+    [CNItemLineID] bigint NOT NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [IsDraft] int NOT NULL DEFAULT 0,
+    [TransportPackageID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ReceiverAreaID] bigint NOT NULL DEFAULT 0,
+    [ReceiverDepotID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ConsignmentInvoiceDocument] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [Reference] nvarchar(255) NOT NULL DEFAULT '',
+    [Filename] nvarchar(255) NOT NULL DEFAULT '',
+    [FolderName] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [ConsignmentScanFile] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Filename] nvarchar(255) NOT NULL DEFAULT '',
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [DebtorCommsDetails] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AttachFileFormatTypeID] bigint NOT NULL DEFAULT 0,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [DeliveryMethodID] bigint NOT NULL DEFAULT 0,
+    [EmailTypeID] bigint NOT NULL DEFAULT 0,
+    [ExportMailingTypeID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [DeliveryChargeAccount] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ReferenceID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [DeliveryRun] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DepotID] bigint NOT NULL DEFAULT 0,
+    [Code] nvarchar(255) NOT NULL DEFAULT '',
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [Active] int NOT NULL DEFAULT 1,
+    [Notes] nvarchar(max) NOT NULL DEFAULT '',
+    [LastUpdated] datetime NULL,
+    [DoNotScheduleFlag] int NOT NULL DEFAULT 0,
+    [SubcontractorID] bigint NOT NULL DEFAULT 0,
+    [AutoManifestTimeFrom] datetime NULL,
+    [AutoManifestTimeTo] datetime NULL,
+    [CutOffTime] datetime NULL,
+    [NextDayCutOffFlag] int NOT NULL DEFAULT 0,
+    [BusinessDaysInAdvance] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [DeliveryRun_ML] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NOT NULL DEFAULT '',
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [DeliveryRunID] bigint NOT NULL DEFAULT 0,
+    [LanguageID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [DeliveryRunArea] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DeliveryRunID] bigint NOT NULL DEFAULT 0,
+    [PickupDeliveryAreaID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [DeliveryRunDay] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DeliveryRunID] bigint NOT NULL DEFAULT 0,
+    [OffsetDays] int NOT NULL DEFAULT 0,
+    [StartTime] datetime NULL
+)
+GO
+
+CREATE TABLE [DeliveryRunPostCode] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DeliveryRunID] bigint NOT NULL DEFAULT 0,
+    [PostCode] nvarchar(255) NOT NULL DEFAULT '',
+    [Suburb] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [DirectoryConfig] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DirectoryTypeID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [DirectoryPath] nvarchar(max) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [MeterReading] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ReferenceTypeID] bigint NOT NULL DEFAULT 0,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [ReferenceLineID] bigint NOT NULL DEFAULT 0,
+    [LineNumber] int NOT NULL DEFAULT 0,
+    [Code] nvarchar(255) NOT NULL DEFAULT '',
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [Value] nvarchar(255) NOT NULL DEFAULT '',
+    [RecordingTypeID] bigint NOT NULL DEFAULT 0,
+    [Latitude] float NOT NULL DEFAULT 0,
+    [Longitude] float NOT NULL DEFAULT 0,
+    [CreatedDateTime] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [ValueEnteredDateTime] datetime NULL,
+    [ValueEnteredByID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PDA_ConsignmentPalletQueue] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PDAUID] nvarchar(255) NOT NULL DEFAULT '',
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [PalletCompanyID] bigint NOT NULL DEFAULT 0,
+    [QtyIn] decimal(18,6) NOT NULL DEFAULT 0,
+    [QtyOut] decimal(18,6) NOT NULL DEFAULT 0,
+    [PalletTransferNo] nvarchar(255) NOT NULL DEFAULT '',
+    [QtyExchange] decimal(18,6) NOT NULL DEFAULT 0,
+    [IsManuallyCompleted] int NOT NULL DEFAULT 0,
+    [PODID] bigint NOT NULL DEFAULT 0,
+    [IsOnPOD] int NOT NULL DEFAULT 0,
+    [LastUserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PDA_ConsignmentPhotoQueue] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PDAUID] nvarchar(255) NOT NULL DEFAULT '',
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [TransportPackageID] bigint NOT NULL DEFAULT 0,
+    [EventTypeID] int NOT NULL DEFAULT 0,
+    [FileName] nvarchar(255) NOT NULL DEFAULT '',
+    [FileContent] varbinary(max) NULL,
+    [Latitude] float NOT NULL DEFAULT 0,
+    [Longitude] float NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PDA_DriverExtraCharges] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PDAUID] nvarchar(255) NOT NULL DEFAULT '',
+    [POPID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [ChargeID] bigint NOT NULL DEFAULT 0,
+    [ChargeQuantity] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargeAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargeNotes] nvarchar(max) NOT NULL DEFAULT '',
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [DriverID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PDA_LocationLog] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DeviceID] nvarchar(255) NOT NULL DEFAULT '',
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [Timestamp] datetime NULL,
+    [Latitude] float NOT NULL DEFAULT 0,
+    [Longitude] float NOT NULL DEFAULT 0,
+    [Speed] float NOT NULL DEFAULT 0,
+    [Course] float NOT NULL DEFAULT 0,
+    [Altitude] float NOT NULL DEFAULT 0,
+    [Accuracy] float NOT NULL DEFAULT 0,
+    [ServerDatetime] datetime NULL,
+    [MachineName] nvarchar(255) NOT NULL DEFAULT '',
+    [LocationEventID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PDA_ManifestQueue] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [TransportPackageID] bigint NOT NULL DEFAULT 0,
+    [UpdateType] int NOT NULL DEFAULT 0,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [WhenQueued] datetime NULL,
+    [Processed] int NOT NULL DEFAULT 0,
+    [LastError] nvarchar(max) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [PDA_Pickups] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [Notified] bit NOT NULL DEFAULT 0,
+    [Pickedup] bit NOT NULL DEFAULT 0,
+    [NotPickedUp] bit NOT NULL DEFAULT 0,
+    [TailLiftOnPickupFlag] int NOT NULL DEFAULT 0,
+    [SideLoaderOnPickupFlag] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PDA_UpdateQueue] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PDAUID] nvarchar(255) NOT NULL DEFAULT '',
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [DepotID] bigint NOT NULL DEFAULT 0,
+    [DriverID] bigint NOT NULL DEFAULT 0,
+    [DateSigned] datetime NULL,
+    [Arrived] datetime NULL,
+    [ReceivedBy] nvarchar(255) NOT NULL DEFAULT '',
+    [ConditionID] bigint NOT NULL DEFAULT 0,
+    [ConditionNote] nvarchar(max) NOT NULL DEFAULT '',
+    [PODReasonID] bigint NOT NULL DEFAULT 0,
+    [Latitude] float NOT NULL DEFAULT 0,
+    [Longitude] float NOT NULL DEFAULT 0,
+    [SignatureImage] varbinary(max) NULL,
+    [IsAdditionalPOD] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PDA_UpdateQueueItems] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PDAUID] nvarchar(255) NOT NULL DEFAULT '',
+    [Barcode] nvarchar(255) NOT NULL DEFAULT '',
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [RemoveFromManifest] bit NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [CNItemLineID] bigint NOT NULL DEFAULT 0,
+    [NotDeliveredReasonID] bigint NOT NULL DEFAULT 0,
+    [NotDeliveredReasonNote] nvarchar(max) NOT NULL DEFAULT '',
+    [TransportPackageID] bigint NOT NULL DEFAULT 0,
+    [TailLiftOnDeliveryFlag] int NOT NULL DEFAULT 0,
+    [SideLoaderOnDeliveryFlag] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PickupDeliveryAreaDepot] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DepotID] bigint NOT NULL DEFAULT 0,
+    [PickupDeliveryAreaID] bigint NOT NULL DEFAULT 0,
+    [IsDefault] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [Postcode] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Postcode] nvarchar(255) NOT NULL DEFAULT '',
+    [Suburb] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [PostCodeToDeliveryArea] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Suburb] nvarchar(255) NOT NULL DEFAULT '',
+    [PostCode] nvarchar(255) NOT NULL DEFAULT '',
+    [PickupDeliveryAreaID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [DateCreated] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [DateUpdated] datetime NULL,
+    [UpdatedByID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PostCodeToDeliveryAreaCustomer] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PostCodeToDeliveryAreaID] bigint NOT NULL DEFAULT 0,
+    [CustomerGroupID] bigint NOT NULL DEFAULT 0,
+    [CustomerID] bigint NOT NULL DEFAULT 0,
+    [PickupDeliveryAreaID] bigint NOT NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [DateUpdated] datetime NULL,
+    [UpdatedByID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [RouteLines] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [RouteHeaderID] bigint NOT NULL DEFAULT 0,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [RefType] int NOT NULL DEFAULT 0,
+    [Distance] decimal(18,6) NOT NULL DEFAULT 0,
+    [Sequence] int NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [ServerConsignmentDimensions] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentLineID] bigint NOT NULL DEFAULT 0,
+    [Items] decimal(18,6) NOT NULL DEFAULT 0,
+    [Pallets] decimal(18,6) NOT NULL DEFAULT 0,
+    [Weight] decimal(18,6) NOT NULL DEFAULT 0,
+    [Width] decimal(18,6) NOT NULL DEFAULT 0,
+    [Length] decimal(18,6) NOT NULL DEFAULT 0,
+    [Cubic] decimal(18,6) NOT NULL DEFAULT 0,
+    [Height] decimal(18,6) NOT NULL DEFAULT 0,
+    [PrintLabelsFlag] int NOT NULL DEFAULT 0,
+    [CNItemLineID] int NOT NULL DEFAULT 0,
+    [ServerQueueID] int NOT NULL DEFAULT 0,
+    [IsDeletionFlag] int NOT NULL DEFAULT 0,
+    [LineReference] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [ServerConsignmentNewLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [LineNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ServerConsignmentLineID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [Reference] nvarchar(255) NOT NULL DEFAULT '',
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [CommodityID] bigint NOT NULL DEFAULT 0,
+    [FreightTypeID] bigint NOT NULL DEFAULT 0,
+    [ProdAltUOMID] bigint NOT NULL DEFAULT 0,
+    [UOMID] bigint NOT NULL DEFAULT 0,
+    [ServerQueueID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SubcontractorPaymentDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SubcontractorPaymentHeaderID] bigint NOT NULL DEFAULT 0,
+    [WorkingDate] datetime NULL,
+    [WorkingHours] float NOT NULL DEFAULT 0,
+    [HourlyRate] decimal(18,6) NOT NULL DEFAULT 0,
+    [TypeID] bigint NOT NULL DEFAULT 0,
+    [LineNotes] nvarchar(max) NOT NULL DEFAULT '',
+    [LineTotalCost] nvarchar(255) NOT NULL DEFAULT '',
+    [Override] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SubcontractorPaymentHeader] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PaymentNo] nvarchar(255) NOT NULL DEFAULT '',
+    [PaymentDate] datetime NULL,
+    [SubcontractorID] bigint NOT NULL DEFAULT 0,
+    [HourlyRate] decimal(18,6) NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NOT NULL DEFAULT '',
+    [TotalDeliveryHours] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalPickupHours] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalDeliveryCost] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalPickupCost] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalAmount] float NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [GLLocationID] bigint NOT NULL DEFAULT 0,
+    [CreatedBy] bigint NOT NULL DEFAULT 0,
+    [LastUpdatedBy] bigint NOT NULL DEFAULT 0,
+    [NetAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalTax] decimal(18,6) NOT NULL DEFAULT 0,
+    [CreatedDate] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [Printed] int NOT NULL DEFAULT 0,
+    [InvoiceID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_CNPreDelivery] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConfirmationResultID] bigint NOT NULL DEFAULT 0,
+    [SenderReceiverID] bigint NOT NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [UpdatedByID] bigint NOT NULL DEFAULT 0,
+    [BookedWith] nvarchar(255) NOT NULL DEFAULT '',
+    [BookinDate] datetime NULL
+)
+GO
+
+CREATE TABLE [TMS_CNPreDeliveryLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [CNPreDeliveryID] bigint NOT NULL DEFAULT 0,
+    [ConfirmedDeliveryDate] datetime NULL,
+    [Notes] nvarchar(max) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [TMS_CNQuote] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Consignment_Number] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [TMS_CNQuoteExtraCharge] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ChargeID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [Priority] int NOT NULL DEFAULT 0,
+    [Quantity] float NOT NULL DEFAULT 0,
+    [FixedAmount] float NOT NULL DEFAULT 0,
+    [Rate] float NOT NULL DEFAULT 0,
+    [TaxAmount] float NOT NULL DEFAULT 0,
+    [TaxID] bigint NOT NULL DEFAULT 0,
+    [Total] float NOT NULL DEFAULT 0,
+    [Comment] nvarchar(max) NOT NULL DEFAULT '',
+    [Override] int NOT NULL DEFAULT 0,
+    [GLAccountID] bigint NOT NULL DEFAULT 0,
+    [AutoPopulated] int NOT NULL DEFAULT 0,
+    [AutoPopulatedByContext] int NOT NULL DEFAULT 0,
+    [AutoPopulatedLinkID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_CommodityDebtor] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CommodityID] bigint NOT NULL DEFAULT 0,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [BlockUse] int NOT NULL DEFAULT 0,
+    [AllowUse] int NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentBCTI] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [BCTI_ProposedAmt] float NOT NULL DEFAULT 0,
+    [BCTI_PaymentAmt] float NOT NULL DEFAULT 0,
+    [BCTI_InvoiceDate] datetime NULL,
+    [BCTI_FileDate] datetime NULL,
+    [BCTI_Reference] nvarchar(255) NOT NULL DEFAULT '',
+    [BCTI_InvoiceNo] nvarchar(255) NOT NULL DEFAULT '',
+    [ConsignCreditID] bigint NOT NULL DEFAULT 0,
+    [Reconciled] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentBookingReference] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [BookingReference] nvarchar(255) NOT NULL DEFAULT '',
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentBookingReferences] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [BookingReference] nvarchar(255) NOT NULL DEFAULT '',
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentChangeLog] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [DateUpdated] datetime NULL,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [ReasonID] bigint NOT NULL DEFAULT 0,
+    [DateSent] datetime NULL,
+    [NotSent] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentStatusID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentCostUpload] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Charges] float NOT NULL DEFAULT 0,
+    [UploadDateTime] datetime NULL,
+    [InvoiceNo] nvarchar(255) NOT NULL DEFAULT '',
+    [ConsignmentNo] nvarchar(255) NOT NULL DEFAULT '',
+    [Reversed] int NOT NULL DEFAULT 0,
+    [SubcontractorCode] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentExternalTracking] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [Barcode] nvarchar(255) NOT NULL DEFAULT '',
+    [Status] nvarchar(255) NOT NULL DEFAULT '',
+    [MilestoneDate] datetime NULL,
+    [ETA] datetime NULL
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentNumber] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [SenderReceiverID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [CreatedDate] datetime NULL,
+    [CreatedBy] bigint NOT NULL DEFAULT 0,
+    [StatusChangedBy] bigint NOT NULL DEFAULT 0,
+    [WrittenBy] bigint NOT NULL DEFAULT 0,
+    [WrittenTxnDate] datetime NULL
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentPhotos] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PDAUID] nvarchar(255) NOT NULL DEFAULT '',
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [EventTypeID] int NOT NULL DEFAULT 0,
+    [FileName] nvarchar(255) NOT NULL DEFAULT '',
+    [Latitude] float NOT NULL DEFAULT 0,
+    [Longitude] float NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentTemplate] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NOT NULL DEFAULT '',
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [Pickup_Monday] int NOT NULL DEFAULT 0,
+    [Pickup_Tuesday] int NOT NULL DEFAULT 0,
+    [Pickup_Wednesday] int NOT NULL DEFAULT 0,
+    [Pickup_Thursday] int NOT NULL DEFAULT 0,
+    [Pickup_Friday] int NOT NULL DEFAULT 0,
+    [Pickup_Saturday] int NOT NULL DEFAULT 0,
+    [Pickup_Sunday] int NOT NULL DEFAULT 0,
+    [AutoCreate] int NOT NULL DEFAULT 0,
+    [AutoCreate_StartDate] datetime NULL,
+    [AutoCreate_EndDate] datetime NULL,
+    [AutoCreate_DaysPriorToPickup] int NOT NULL DEFAULT 0,
+    [Consignment_Number] nvarchar(255) NOT NULL DEFAULT '',
+    [Consignment_Reference] nvarchar(255) NOT NULL DEFAULT '',
+    [Consignment_Date] datetime NULL,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [CustomerReference] nvarchar(255) NOT NULL DEFAULT '',
+    [SenderID] bigint NOT NULL DEFAULT 0,
+    [SenderManAddress] int NOT NULL DEFAULT 0,
+    [SenderAddressID] bigint NOT NULL DEFAULT 0,
+    [SenderName] nvarchar(255) NOT NULL DEFAULT '',
+    [SenderContactName] nvarchar(255) NOT NULL DEFAULT '',
+    [SenderTelephoneNo] nvarchar(255) NOT NULL DEFAULT '',
+    [SenderAreaID] bigint NOT NULL DEFAULT 0,
+    [PickupFlag] int NOT NULL DEFAULT 0,
+    [PickupDate] datetime NULL,
+    [PickupTimeFrom] datetime NULL,
+    [PickupTimeTo] datetime NULL,
+    [ReceiverID] bigint NOT NULL DEFAULT 0,
+    [ReceiverManAddress] int NOT NULL DEFAULT 0,
+    [ReceiverAddressID] bigint NOT NULL DEFAULT 0,
+    [ReceiverName] nvarchar(255) NOT NULL DEFAULT '',
+    [ReceiverContactName] nvarchar(255) NOT NULL DEFAULT '',
+    [ReceiverTelephoneNo] nvarchar(255) NOT NULL DEFAULT '',
+    [ReceiverAreaID] bigint NOT NULL DEFAULT 0,
+    [DeliveryFlag] int NOT NULL DEFAULT 0,
+    [DeliveryDate] datetime NULL,
+    [DeliveryTimeFrom] datetime NULL,
+    [DeliveryTimeTo] datetime NULL,
+    [ActualDeliveryDate] datetime NULL,
+    [ActualDeliveryTime] datetime NULL,
+    [FinancialStatusID] bigint NOT NULL DEFAULT 0,
+    [PhysicalStatusID] bigint NOT NULL DEFAULT 0,
+    [Instructions] nvarchar(max) NOT NULL DEFAULT '',
+    [FreightTypeID] bigint NOT NULL DEFAULT 0,
+    [SalesmanID] bigint NOT NULL DEFAULT 0,
+    [PrintedFlag] int NOT NULL DEFAULT 0,
+    [PODRequiredFlag] int NOT NULL DEFAULT 0,
+    [TransportModeID] bigint NOT NULL DEFAULT 0,
+    [ChargeZoneID] bigint NOT NULL DEFAULT 0,
+    [DGClassID] bigint NOT NULL DEFAULT 0,
+    [DGSubClassID] bigint NOT NULL DEFAULT 0,
+    [DGUNIDNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [DGShippingDesc] nvarchar(255) NOT NULL DEFAULT '',
+    [DGPAckGroupID] bigint NOT NULL DEFAULT 0,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [SubTotal] decimal(18,6) NOT NULL DEFAULT 0,
+    [OrgSubTotal] decimal(18,6) NOT NULL DEFAULT 0,
+    [OverrideSubTotal] int NOT NULL DEFAULT 0,
+    [ExtraCharges] decimal(18,6) NOT NULL DEFAULT 0,
+    [Tax] decimal(18,6) NOT NULL DEFAULT 0,
+    [Total] decimal(18,6) NOT NULL DEFAULT 0,
+    [Note] nvarchar(max) NOT NULL DEFAULT '',
+    [Forwarding_PreforwarderID] bigint NOT NULL DEFAULT 0,
+    [Forwarding_OnforwarderID] bigint NOT NULL DEFAULT 0,
+    [Forwarding_PreforwardingReference] nvarchar(255) NOT NULL DEFAULT '',
+    [Forwarding_OnforwardingReference] nvarchar(255) NOT NULL DEFAULT '',
+    [InsurerOfGoods] nvarchar(255) NOT NULL DEFAULT '',
+    [InsuredValue] float NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [DateEntered] datetime NULL,
+    [AutoPickup] int NOT NULL DEFAULT 0,
+    [AutoDelivery] int NOT NULL DEFAULT 0,
+    [CubicWeight] float NOT NULL DEFAULT 0,
+    [ChargeWeight] float NOT NULL DEFAULT 0,
+    [CubicOnForwardWeight] float NOT NULL DEFAULT 0,
+    [ChargeOnForwardWeight] float NOT NULL DEFAULT 0,
+    [CustomerManAddress] int NOT NULL DEFAULT 0,
+    [CustomerAddress] nvarchar(255) NOT NULL DEFAULT '',
+    [CustomerContactName] nvarchar(255) NOT NULL DEFAULT '',
+    [CustomerName] nvarchar(255) NOT NULL DEFAULT '',
+    [InvoiceID] bigint NOT NULL DEFAULT 0,
+    [CNQuoteID] bigint NOT NULL DEFAULT 0,
+    [CustomerOrderID] bigint NOT NULL DEFAULT 0,
+    [ConsignImported] int NOT NULL DEFAULT 0,
+    [WebUserID] bigint NOT NULL DEFAULT 0,
+    [PickupDepotID] bigint NOT NULL DEFAULT 0,
+    [DeliveryDepotID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentTemplateExtraCharges] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ChargeID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [Priority] int NOT NULL DEFAULT 0,
+    [Quantity] float NOT NULL DEFAULT 0,
+    [FixedAmount] float NOT NULL DEFAULT 0,
+    [Rate] float NOT NULL DEFAULT 0,
+    [TaxID] bigint NOT NULL DEFAULT 0,
+    [TaxAmount] float NOT NULL DEFAULT 0,
+    [Total] float NOT NULL DEFAULT 0,
+    [Comment] nvarchar(max) NOT NULL DEFAULT '',
+    [Override] int NOT NULL DEFAULT 0,
+    [GLAccountID] bigint NOT NULL DEFAULT 0,
+    [AutoPopulated] int NOT NULL DEFAULT 0,
+    [AutoPopulatedByContext] int NOT NULL DEFAULT 0,
+    [AutoPopulatedLinkID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ConsignmentTemplateLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [LineNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [Reference] nvarchar(255) NOT NULL DEFAULT '',
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [CommodityID] bigint NOT NULL DEFAULT 0,
+    [Items] decimal(18,6) NOT NULL DEFAULT 0,
+    [Pallets] decimal(18,6) NOT NULL DEFAULT 0,
+    [PalletTypeID] bigint NOT NULL DEFAULT 0,
+    [PalletSpaces] decimal(18,6) NOT NULL DEFAULT 0,
+    [Weight] float NOT NULL DEFAULT 0,
+    [Width] decimal(18,6) NOT NULL DEFAULT 0,
+    [Length] decimal(18,6) NOT NULL DEFAULT 0,
+    [Height] decimal(18,6) NOT NULL DEFAULT 0,
+    [Cubic] float NOT NULL DEFAULT 0,
+    [ChargeQuantity] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargingMethodID] bigint NOT NULL DEFAULT 0,
+    [ChargeRate] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargeFixedAmt] decimal(18,6) NOT NULL DEFAULT 0,
+    [MinChargeAmt] decimal(18,6) NOT NULL DEFAULT 0,
+    [TaxID] bigint NOT NULL DEFAULT 0,
+    [LineTax] float NOT NULL DEFAULT 0,
+    [LineTotal] float NOT NULL DEFAULT 0,
+    [Comment] nvarchar(max) NOT NULL DEFAULT '',
+    [DGClassID] bigint NOT NULL DEFAULT 0,
+    [DGSubClassID] bigint NOT NULL DEFAULT 0,
+    [DGUNIDNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [DGShippingDesc] nvarchar(255) NOT NULL DEFAULT '',
+    [DGPackGroupID] bigint NOT NULL DEFAULT 0,
+    [DGPackTypeDesc] nvarchar(255) NOT NULL DEFAULT '',
+    [DGNumberOfPacks] int NOT NULL DEFAULT 0,
+    [DGQty] float NOT NULL DEFAULT 0,
+    [DG_UOMID] bigint NOT NULL DEFAULT 0,
+    [FreightTypeID] bigint NOT NULL DEFAULT 0,
+    [DGFreightFlag] int NOT NULL DEFAULT 0,
+    [UOMID] bigint NOT NULL DEFAULT 0,
+    [DeclaredItems] decimal(18,6) NOT NULL DEFAULT 0,
+    [DeclaredPallets] decimal(18,6) NOT NULL DEFAULT 0,
+    [DeclaredWeight] float NOT NULL DEFAULT 0,
+    [DeclaredWidth] float NOT NULL DEFAULT 0,
+    [DeclaredLength] float NOT NULL DEFAULT 0,
+    [DeclaredHeight] float NOT NULL DEFAULT 0,
+    [DeclaredCubic] float NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_Container] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ContainerTypeID] bigint NOT NULL DEFAULT 0,
+    [ContainerNo] nvarchar(255) NOT NULL DEFAULT '',
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [Active] int NOT NULL DEFAULT 1,
+    [CreatedDate] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [CreatedBy] bigint NOT NULL DEFAULT 0,
+    [LastUpdatedBy] bigint NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [Weight] bigint NOT NULL DEFAULT 0,
+    [CustomerContainer] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ContainerTracking] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ContainerID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [DepotID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [ArrivedDate] datetime NULL,
+    [SenderReceiverID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [TransportPackageID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_DriverDocument] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DriverID] bigint NOT NULL DEFAULT 0,
+    [FileName] nvarchar(255) NOT NULL DEFAULT '',
+    [DisplayFileName] nvarchar(255) NOT NULL DEFAULT '',
+    [WhenAdded] datetime NULL,
+    [AddedByID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_DriverPayment] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PaymentNo] nvarchar(255) NOT NULL DEFAULT '',
+    [PaymentDate] datetime NULL,
+    [DriverID] bigint NOT NULL DEFAULT 0,
+    [RunsheetID] bigint NOT NULL DEFAULT 0,
+    [OperatingDepotID] bigint NOT NULL DEFAULT 0,
+    [ReasonID] bigint NOT NULL DEFAULT 0,
+    [Amount] float NOT NULL DEFAULT 0,
+    [Remarks] nvarchar(255) NOT NULL DEFAULT '',
+    [Active] int NOT NULL DEFAULT 1,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [TMS_DriverPaymtDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DriverPaymtHeaderID] bigint NOT NULL DEFAULT 0,
+    [WorkingDate] datetime NULL,
+    [WorkingHours] float NOT NULL DEFAULT 0,
+    [LineNotes] nvarchar(max) NOT NULL DEFAULT '',
+    [HourlyRate] float NOT NULL DEFAULT 0,
+    [LineTotalCost] nvarchar(255) NOT NULL DEFAULT '',
+    [TypeID] bigint NOT NULL DEFAULT 0,
+    [Override] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_DriverPaymtHeader] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PaymentNo] nvarchar(255) NOT NULL DEFAULT '',
+    [PaymentDate] datetime NULL,
+    [DriverID] bigint NOT NULL DEFAULT 0,
+    [HourlyRate] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalDeliveryHours] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalPickupHours] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalDeliveryCost] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalPickupCost] decimal(18,6) NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NOT NULL DEFAULT '',
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [GLLocationID] bigint NOT NULL DEFAULT 0,
+    [CreatedBy] bigint NOT NULL DEFAULT 0,
+    [LastUpdatedBy] bigint NOT NULL DEFAULT 0,
+    [CreatedDate] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [Printed] int NOT NULL DEFAULT 0,
+    [NetAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalTax] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [InvoiceID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_DriverRoute] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [DriverID] bigint NOT NULL DEFAULT 0,
+    [ManifestLineID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ItemNo] int NOT NULL DEFAULT 0,
+    [OrderPosition] int NOT NULL DEFAULT 0,
+    [LastUpdatedBy] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [TMS_FreightTypeProfile] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Name] nvarchar(255) NOT NULL DEFAULT '',
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [CommodityID] bigint NOT NULL DEFAULT 0,
+    [FreightTypeID] bigint NOT NULL DEFAULT 0,
+    [DGUNIDNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [DGClassID] bigint NOT NULL DEFAULT 0,
+    [DGPackGroupID] bigint NOT NULL DEFAULT 0,
+    [DGShippingDesc] nvarchar(255) NOT NULL DEFAULT '',
+    [Weight] decimal(18,6) NOT NULL DEFAULT 0,
+    [Length] decimal(18,6) NOT NULL DEFAULT 0,
+    [Width] decimal(18,6) NOT NULL DEFAULT 0,
+    [Height] decimal(18,6) NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [CreatedDate] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [LastUpdatedBy] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_GPSConsignment] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [GPSConsignmentID] nvarchar(255) NOT NULL DEFAULT '',
+    [GPSUnitID] nvarchar(255) NOT NULL DEFAULT '',
+    [GPSStatus] nvarchar(255) NOT NULL DEFAULT '',
+    [GPSText] nvarchar(max) NOT NULL DEFAULT '',
+    [GPSJobFound] int NOT NULL DEFAULT 0,
+    [GPSDateTime] datetime NULL,
+    [LANTAVIAJobFound] int NOT NULL DEFAULT 0,
+    [LANTAVIATrackingID] bigint NOT NULL DEFAULT 0,
+    [LANTAVIAConsignmentID] bigint NOT NULL DEFAULT 0,
+    [LANTAVIAManifestID] bigint NOT NULL DEFAULT 0,
+    [LANTAVIAChangedDate] datetime NULL,
+    [ICSGPSRequest] nvarchar(255) NOT NULL DEFAULT '',
+    [ICSGPSRequestDate] datetime NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [GPSFleetID] bigint NOT NULL DEFAULT 0,
+    [LANTAVIAFleetID] bigint NOT NULL DEFAULT 0,
+    [LANTAVIAUnitID] nvarchar(255) NOT NULL DEFAULT '',
+    [GPSVehicle] nvarchar(255) NOT NULL DEFAULT '',
+    [GPSDriver] nvarchar(255) NOT NULL DEFAULT '',
+    [LANTAVIAOrderPosition] int NOT NULL DEFAULT 0,
+    [GPSOrderPosition] int NOT NULL DEFAULT 0,
+    [Processed] int NOT NULL DEFAULT 0,
+    [ICSGPSSystemID] bigint NOT NULL DEFAULT 0,
+    [GPSStartTime] datetime NULL,
+    [GPSPickupTime] datetime NULL,
+    [GPSCompleteTime] datetime NULL,
+    [PODRequested] datetime NULL,
+    [PODObtained] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_GPSDriver] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DriverID] bigint NOT NULL DEFAULT 0,
+    [GPSDriverID] bigint NOT NULL DEFAULT 0,
+    [FleetID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ManifestActivity] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TypeID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [LastUpdated] datetime NULL,
+    [LastUpdatedBy] bigint NOT NULL DEFAULT 0,
+    [DurationDay] decimal(18,6) NOT NULL DEFAULT 0,
+    [DurationHour] decimal(18,6) NOT NULL DEFAULT 0,
+    [DurationMinute] decimal(18,6) NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [TMS_ManifestConsignmentCost] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [Cost] float NOT NULL DEFAULT 0,
+    [Override] int NOT NULL DEFAULT 0,
+    [DateUpdated] datetime NULL,
+    [ManifestRevenue] decimal(18,6) NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ManifestLineNotDeliveredReason] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ManifestLineID] bigint NOT NULL DEFAULT 0,
+    [ReasonID] bigint NOT NULL DEFAULT 0,
+    [ReasonNote] nvarchar(max) NOT NULL DEFAULT '',
+    [CreatedDateTime] datetime NULL,
+    [CreatedUserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ManifestTemplate] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Pickup_Monday] int NOT NULL DEFAULT 0,
+    [Pickup_Tuesday] int NOT NULL DEFAULT 0,
+    [Pickup_Wednesday] int NOT NULL DEFAULT 0,
+    [Pickup_Thursday] int NOT NULL DEFAULT 0,
+    [Pickup_Friday] int NOT NULL DEFAULT 0,
+    [Pickup_Saturday] int NOT NULL DEFAULT 0,
+    [Pickup_Sunday] int NOT NULL DEFAULT 0,
+    [AutoCreate] int NOT NULL DEFAULT 0,
+    [AutoCreate_StartDate] datetime NULL,
+    [AutoCreate_EndDate] datetime NULL,
+    [AutoCreate_DaysPriorToPickup] int NOT NULL DEFAULT 0,
+    [Code] nvarchar(255) NOT NULL DEFAULT '',
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [FromDepotID] bigint NOT NULL DEFAULT 0,
+    [ToDepotID] bigint NOT NULL DEFAULT 0,
+    [DeliveryRunID] bigint NOT NULL DEFAULT 0,
+    [RouteCodeID] bigint NOT NULL DEFAULT 0,
+    [VehicleTypeID] bigint NOT NULL DEFAULT 0,
+    [LoadTypeID] bigint NOT NULL DEFAULT 0,
+    [DriverID] bigint NOT NULL DEFAULT 0,
+    [FleetID] bigint NOT NULL DEFAULT 0,
+    [TruckID] bigint NOT NULL DEFAULT 0,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [SubcontractorID] bigint NOT NULL DEFAULT 0,
+    [CarrierID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ManifestTimes] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [TimeTypeID] bigint NOT NULL DEFAULT 0,
+    [EstStartTime] datetime NULL,
+    [EstEndTime] datetime NULL
+)
+GO
+
+CREATE TABLE [TMS_Odometer] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [FleetID] bigint NOT NULL DEFAULT 0,
+    [InstallDate] datetime NULL,
+    [InstallOdomKms] int NOT NULL DEFAULT 0,
+    [Offset] int NOT NULL DEFAULT 0,
+    [RetiredDate] datetime NULL,
+    [RetireOdomKms] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_OdometerReading] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [FleetID] bigint NOT NULL DEFAULT 0,
+    [ReadDate] datetime NULL,
+    [IndicatedOdomKms] int NOT NULL DEFAULT 0,
+    [ActualOdomKms] int NOT NULL DEFAULT 0,
+    [TypeID] bigint NOT NULL DEFAULT 0,
+    [DateEntered] datetime NULL,
+    [Confirmed] int NOT NULL DEFAULT 0,
+    [ReferenceID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_POD] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DriverID] bigint NOT NULL DEFAULT 0,
+    [DateSigned] datetime NULL,
+    [ReceivedBy] nvarchar(255) NOT NULL DEFAULT '',
+    [ConditionID] bigint NOT NULL DEFAULT 0,
+    [ConditionNote] nvarchar(max) NOT NULL DEFAULT '',
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [DateArrived] datetime NULL,
+    [PDAUID] nvarchar(255) NOT NULL DEFAULT '',
+    [PODReasonID] bigint NOT NULL DEFAULT 0,
+    [SignatureImage] varbinary(max) NULL,
+    [Lat] float NOT NULL DEFAULT 0,
+    [Long] float NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_POD_CNItemLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PODID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [CNItemLineID] bigint NOT NULL DEFAULT 0,
+    [ManifestLineID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_POP] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DriverID] bigint NOT NULL DEFAULT 0,
+    [ReasonID] bigint NOT NULL DEFAULT 0,
+    [ReasonNote] nvarchar(max) NOT NULL DEFAULT '',
+    [Lat] float NOT NULL DEFAULT 0,
+    [Long] float NOT NULL DEFAULT 0,
+    [Signature] varbinary(max) NULL,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [DateTime] datetime NULL,
+    [DateArrived] datetime NULL,
+    [ProcessedDatetime] datetime NULL,
+    [TransportPackageID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_POP_CNItemLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ManifestLineID] bigint NOT NULL DEFAULT 0,
+    [CNItemLineID] bigint NOT NULL DEFAULT 0,
+    [ReasonID] bigint NOT NULL DEFAULT 0,
+    [TailLiftOnPickupFlag] int NOT NULL DEFAULT 0,
+    [SideLoaderOnPickupFlag] int NOT NULL DEFAULT 0,
+    [ProcessedDatetime] datetime NULL,
+    [ReasonNote] nvarchar(max) NOT NULL DEFAULT '',
+    [POPID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_PreDeliveryConfirmation] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [SenderReceiverID] bigint NOT NULL DEFAULT 0,
+    [ManifestStartDate] datetime NULL,
+    [ManifestFinishDate] datetime NULL,
+    [ConsignmentDeliveryDate] datetime NULL,
+    [DateCreated] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [UpdatedByID] bigint NOT NULL DEFAULT 0,
+    [BookedWith] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [TMS_PreDeliveryConfirmationLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PreDeliveryConfirmationID] bigint NOT NULL DEFAULT 0,
+    [ReferenceTableID] bigint NOT NULL DEFAULT 0,
+    [ReferenceTableTypeID] bigint NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NOT NULL DEFAULT '',
+    [ConfirmResultID] bigint NOT NULL DEFAULT 0,
+    [ConfirmedDeliveryDate] datetime NULL,
+    [AttemptNumber] int NOT NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [ResultCode] nvarchar(255) NOT NULL DEFAULT '',
+    [ResultEnumValue] decimal(18,6) NOT NULL DEFAULT 0,
+    [DateInManifestRange] datetime NULL
+)
+GO
+
+CREATE TABLE [TMS_QAAnswer] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ReferenceType] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [DriverID] bigint NOT NULL DEFAULT 0,
+    [VehicleTypeID] bigint NOT NULL DEFAULT 0,
+    [FleetID] bigint NOT NULL DEFAULT 0,
+    [QuestionSetID] bigint NOT NULL DEFAULT 0,
+    [Latitude] float NOT NULL DEFAULT 0,
+    [Longitude] float NOT NULL DEFAULT 0,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [AnswerTime] datetime NULL,
+    [SignatureImage] varbinary(max) NULL,
+    [TripPlanID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_QAAnswerLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [QAAnswerID] bigint NOT NULL DEFAULT 0,
+    [QuestionSetLineID] bigint NOT NULL DEFAULT 0,
+    [QuestionSetLineNo] int NOT NULL DEFAULT 0,
+    [SpawnedFromQuestionID] bigint NOT NULL DEFAULT 0,
+    [QuestionID] bigint NOT NULL DEFAULT 0,
+    [Question] nvarchar(255) NOT NULL DEFAULT '',
+    [AnswerType] int NOT NULL DEFAULT 0,
+    [AnswerText] nvarchar(max) NOT NULL DEFAULT '',
+    [AnswerNumber] decimal(18,6) NOT NULL DEFAULT 0,
+    [DisplayOrder] int NOT NULL DEFAULT 0,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [LastUpdatedByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [AnswerReferenceID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_SubcontractorCommodity] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SubcontractorID] bigint NOT NULL DEFAULT 0,
+    [CommodityID] bigint NOT NULL DEFAULT 0,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [MinQuantity] float NOT NULL DEFAULT 0,
+    [MaxQuantity] float NOT NULL DEFAULT 0,
+    [PreferredCarrierFlag] int NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [EnteredDate] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [EnteredByID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_SubcontractorCommodityCombination] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SubcontractorCommodityID] bigint NOT NULL DEFAULT 0,
+    [CommodityID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_SubcontractorInvoiceUpload] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SubcontractorCode] nvarchar(255) NOT NULL DEFAULT '',
+    [InvoiceNo] nvarchar(255) NOT NULL DEFAULT '',
+    [UploadDateTime] datetime NULL,
+    [ManifestNo] nvarchar(255) NOT NULL DEFAULT '',
+    [ConsignmentNo] nvarchar(255) NOT NULL DEFAULT '',
+    [Charges] decimal(18,6) NOT NULL DEFAULT 0,
+    [Processed] int NOT NULL DEFAULT 0,
+    [Reversed] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_SubcontractorManifestImport] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SubcontractorCode] nvarchar(255) NOT NULL DEFAULT '',
+    [ManifestNo] nvarchar(255) NOT NULL DEFAULT '',
+    [InvoiceNo] nvarchar(255) NOT NULL DEFAULT '',
+    [Cost] decimal(18,6) NOT NULL DEFAULT 0,
+    [UploadDateTime] datetime NULL
+)
+GO
+
+CREATE TABLE [TMS_SubcontractorZoneLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SubcontractorZoneID] bigint NOT NULL DEFAULT 0,
+    [PostCodeID] bigint NOT NULL DEFAULT 0,
+    [DepotCode] nvarchar(255) NOT NULL DEFAULT '',
+    [SubcontractorID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_TransportPackage] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PackageNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [FromDepotID] bigint NOT NULL DEFAULT 0,
+    [ToDepotID] bigint NOT NULL DEFAULT 0,
+    [PickupAddressID] bigint NOT NULL DEFAULT 0,
+    [PickupAreaID] bigint NOT NULL DEFAULT 0,
+    [DestinationAddressID] bigint NOT NULL DEFAULT 0,
+    [DestinationAreaID] bigint NOT NULL DEFAULT 0,
+    [WhenCreated] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [ContainerID] bigint NOT NULL DEFAULT 0,
+    [PackageTypeID] bigint NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NOT NULL DEFAULT '',
+    [FleetID] bigint NOT NULL DEFAULT 0,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [PrintedFlag] int NOT NULL DEFAULT 0,
+    [DeliverAsPackage] int NOT NULL DEFAULT 0,
+    [ExternalCommodityID] bigint NOT NULL DEFAULT 0,
+    [BookingReference] nvarchar(255) NOT NULL DEFAULT '',
+    [CNItemLineID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_TransportPackageAudit] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TransportPackageID] bigint NOT NULL DEFAULT 0,
+    [ActionID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [CNItemLineID] bigint NOT NULL DEFAULT 0,
+    [DateChanged] datetime NULL,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [DepotID] bigint NOT NULL DEFAULT 0,
+    [SourceID] bigint NOT NULL DEFAULT 0,
+    [WebUserID] bigint NOT NULL DEFAULT 0,
+    [VersionNumber] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [TMS_TransportPackageLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CNItemLineID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [PrevPlanningID] bigint NOT NULL DEFAULT 0,
+    [IsScanned] int NOT NULL DEFAULT 0,
+    [TransportPackageID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_TransportPackageManifestLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TransportPackageID] bigint NOT NULL DEFAULT 0,
+    [ManifestLineID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [CNItemLineID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WebConsignmentField] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [WebUserID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentFieldID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+-- The orders, purchases, creditor invoices and warehouse charges that the transport classes read and write.
+CREATE TABLE [CRM_Notes] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AssignedToUserID] bigint NOT NULL DEFAULT 0,
+    [CategoryID] bigint NOT NULL DEFAULT 0,
+    [CodeID] bigint NOT NULL DEFAULT 0,
+    [CompletionDate] datetime NULL,
+    [Contact] nvarchar(255) NOT NULL DEFAULT '',
+    [CreatedByUserID] bigint NOT NULL DEFAULT 0,
+    [CreatedDateTime] datetime NULL,
+    [CreditorID] bigint NOT NULL DEFAULT 0,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [Detail] nvarchar(255) NOT NULL DEFAULT '',
+    [DocReferenceID] bigint NOT NULL DEFAULT 0,
+    [DocReferenceType] int NOT NULL DEFAULT 0,
+    [FollowupDate] datetime NULL,
+    [IsProspect] int NOT NULL DEFAULT 0,
+    [LastReminder] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [LastUpdatedByUserID] bigint NOT NULL DEFAULT 0,
+    [ManagerID] bigint NOT NULL DEFAULT 0,
+    [NextDueDate] datetime NULL,
+    [NotesTypeID] bigint NOT NULL DEFAULT 0,
+    [PreviousTaskID] bigint NOT NULL DEFAULT 0,
+    [ProgressionStatusID] bigint NOT NULL DEFAULT 0,
+    [ProspectID] bigint NOT NULL DEFAULT 0,
+    [RecurrenceFlag] int NOT NULL DEFAULT 0,
+    [RecurrenceInterval] int NOT NULL DEFAULT 0,
+    [RecurrenceIntervalID] bigint NOT NULL DEFAULT 0,
+    [Reference] nvarchar(255) NOT NULL DEFAULT '',
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [TxnDate] datetime NULL,
+    [TxnNo] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [FMS_CreditorInvoice] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AdjustNoteFlag] int NOT NULL DEFAULT 0,
+    [AdjustNoteInvoiceID] bigint NOT NULL DEFAULT 0,
+    [ApprovedbyID] bigint NOT NULL DEFAULT 0,
+    [BasCategoryID] bigint NOT NULL DEFAULT 0,
+    [BasGSTFreeAmount] float NOT NULL DEFAULT 0,
+    [CreditorID] bigint NOT NULL DEFAULT 0,
+    [CurrencyID] bigint NOT NULL DEFAULT 0,
+    [Discount] float NOT NULL DEFAULT 0,
+    [DocReferenceID] bigint NOT NULL DEFAULT 0,
+    [DocReferenceTypeID] bigint NOT NULL DEFAULT 0,
+    [DoNotApplyTax] int NOT NULL DEFAULT 0,
+    [DoNotBackCalcTax] int NOT NULL DEFAULT 0,
+    [DueDate] datetime NULL,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [ExchangeRate] float NOT NULL DEFAULT 0,
+    [FlagField1] int NOT NULL DEFAULT 0,
+    [FlagField2] int NOT NULL DEFAULT 0,
+    [FlagField3] int NOT NULL DEFAULT 0,
+    [GLPeriodID] bigint NOT NULL DEFAULT 0,
+    [GrossAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [InvoiceDate] datetime NULL,
+    [InvoiceDoc] nvarchar(255) NOT NULL DEFAULT '',
+    [InvoiceNo] nvarchar(255) NOT NULL DEFAULT '',
+    [InvoicePrinted] int NOT NULL DEFAULT 0,
+    [InvoiceRef] nvarchar(255) NOT NULL DEFAULT '',
+    [InvoiceUpdated] int NOT NULL DEFAULT 0,
+    [IsDistributed] int NOT NULL DEFAULT 0,
+    [IsNegativeGSTFree] int NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUpdatedByID] bigint NOT NULL DEFAULT 0,
+    [NettAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NOT NULL DEFAULT '',
+    [NumField1] float NOT NULL DEFAULT 0,
+    [NumField2] float NOT NULL DEFAULT 0,
+    [PaymentApprovedFlag] int NOT NULL DEFAULT 0,
+    [PaymentHoldID] bigint NOT NULL DEFAULT 0,
+    [PurchaseCreditID] bigint NOT NULL DEFAULT 0,
+    [PurchaseOrderID] bigint NOT NULL DEFAULT 0,
+    [PurchaseOrderNo_FreeText] nvarchar(max) NOT NULL DEFAULT '',
+    [RecipientCreated] bigint NOT NULL DEFAULT 0,
+    [ReconciliatedFlag] int NOT NULL DEFAULT 0,
+    [Reference] nvarchar(255) NOT NULL DEFAULT '',
+    [SenderReceiverID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [TaxAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [TextField1] nvarchar(255) NOT NULL DEFAULT '',
+    [TextField2] nvarchar(255) NOT NULL DEFAULT '',
+    [WhenApproved] datetime NULL
+)
+GO
+
+CREATE TABLE [FMS_CreditorInvoiceManifest] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Amount] decimal(18,6) NOT NULL DEFAULT 0,
+    [CreditorInvoiceID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PurchaseOrder] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [OrderNo] nvarchar(255) NOT NULL DEFAULT '',
+    [SupplierSenderReceiverID] bigint NOT NULL DEFAULT 0,
+    [SupplierID] bigint NOT NULL DEFAULT 0,
+    [OrderTypeID] bigint NOT NULL DEFAULT 0,
+    [BackOrderNo] nvarchar(255) NOT NULL DEFAULT '',
+    [CurrencyID] bigint NOT NULL DEFAULT 0,
+    [SupplierName] nvarchar(255) NOT NULL DEFAULT '',
+    [ReceiverName] nvarchar(255) NOT NULL DEFAULT '',
+    [PrintedFlag] int NOT NULL DEFAULT 0,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [OrderDate] datetime NULL,
+    [SupplierContact] nvarchar(255) NOT NULL DEFAULT '',
+    [SupplierTelephone] nvarchar(255) NOT NULL DEFAULT '',
+    [SupplierFax] nvarchar(255) NOT NULL DEFAULT '',
+    [ReceiverContact] nvarchar(255) NOT NULL DEFAULT '',
+    [DateWanted] datetime NULL,
+    [Reference] nvarchar(255) NOT NULL DEFAULT '',
+    [DeliveryDocketNo] nvarchar(255) NOT NULL DEFAULT '',
+    [AuthorisedByID] bigint NOT NULL DEFAULT 0,
+    [Instructions] nvarchar(max) NOT NULL DEFAULT '',
+    [SubTotal] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalExtraCharges] float NOT NULL DEFAULT 0,
+    [Tax] float NOT NULL DEFAULT 0,
+    [TotalAmount] float NOT NULL DEFAULT 0,
+    [OrderNotes] nvarchar(max) NOT NULL DEFAULT '',
+    [SalesOrderID] bigint NOT NULL DEFAULT 0,
+    [AllowBackorderFlag] int NOT NULL DEFAULT 0,
+    [PrincipalID] bigint NOT NULL DEFAULT 0,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [ReceiptDate] datetime NULL,
+    [ReceiptedByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdatedByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [ActualReceiptDate] datetime NULL,
+    [ReceiptNotes] nvarchar(max) NOT NULL DEFAULT '',
+    [IncotermID] bigint NOT NULL DEFAULT 0,
+    [BuyExchangeRateOrig] float NOT NULL DEFAULT 0,
+    [BuyExchangeRate] float NOT NULL DEFAULT 0,
+    [OrigCurrencyID] bigint NOT NULL DEFAULT 0,
+    [SupplierManFlag] int NOT NULL DEFAULT 0,
+    [SupplierAddressID] bigint NOT NULL DEFAULT 0,
+    [ReceiverManFlag] int NOT NULL DEFAULT 0,
+    [ReceiverAddressID] bigint NOT NULL DEFAULT 0,
+    [ReceiverTelephone] nvarchar(255) NOT NULL DEFAULT '',
+    [AllowEarlyFlag] int NOT NULL DEFAULT 0,
+    [ShipVia] nvarchar(255) NOT NULL DEFAULT '',
+    [CustomerOrderID] bigint NOT NULL DEFAULT 0,
+    [FinancialStatusID] bigint NOT NULL DEFAULT 0,
+    [ETADate] datetime NULL,
+    [LocalSubTotal] float NOT NULL DEFAULT 0,
+    [LocalTotalExtraCharges] float NOT NULL DEFAULT 0,
+    [LocalTax] float NOT NULL DEFAULT 0,
+    [LocalTotalAmount] float NOT NULL DEFAULT 0,
+    [ChargeZoneID] bigint NOT NULL DEFAULT 0,
+    [OverseasOrder] int NOT NULL DEFAULT 0,
+    [InvoiceID] bigint NOT NULL DEFAULT 0,
+    [MaxNumberUsed] int NOT NULL DEFAULT 0,
+    [ExtMovementFlag] int NOT NULL DEFAULT 0,
+    [ExportedDate] datetime NULL,
+    [CostsNotUpdated] int NOT NULL DEFAULT 0,
+    [CostPort] nvarchar(255) NOT NULL DEFAULT '',
+    [PaymentTermsID] bigint NOT NULL DEFAULT 0,
+    [IsReCalcExchangeRate] int NOT NULL DEFAULT 0,
+    [ExpectedCartons] decimal(18,6) NOT NULL DEFAULT 0,
+    [AllowReceiptByCarton] int NOT NULL DEFAULT 0,
+    [TotalCartons] int NOT NULL DEFAULT 0,
+    [StockReportedFlag] int NOT NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [PostProcessed] nvarchar(255) NOT NULL DEFAULT '',
+    [UpdateDateTimeOffset] datetime NULL,
+    [AssignedToID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PurchaseOrderCostUpdate] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [UpdateNo] nvarchar(255) NOT NULL DEFAULT '',
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [DateEntered] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [StatusID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PurchaseOrderCostUpdateExtraCharges] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PurchaseOrderCostUpdateID] bigint NOT NULL DEFAULT 0,
+    [CreditorInvoiceID] bigint NOT NULL DEFAULT 0,
+    [ExtraChargeID] bigint NOT NULL DEFAULT 0,
+    [ChargeAmount] float NOT NULL DEFAULT 0,
+    [ApportionMethodID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PurchaseOrderCostUpdateLineExtraCharge] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PurchaseOrderCostUpdateID] bigint NOT NULL DEFAULT 0,
+    [PurchaseOrderLineID] bigint NOT NULL DEFAULT 0,
+    [PurchaseOrderID] bigint NOT NULL DEFAULT 0,
+    [ProductCost] float NOT NULL DEFAULT 0,
+    [ExtraChargeID] bigint NOT NULL DEFAULT 0,
+    [ManualOverrideFlag] int NOT NULL DEFAULT 0,
+    [ProductCostPerc] float NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PurchaseOrderExtraCharges] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PurchaseOrderID] bigint NOT NULL DEFAULT 0,
+    [ChargeID] bigint NOT NULL DEFAULT 0,
+    [Comment] nvarchar(max) NOT NULL DEFAULT '',
+    [ChargePriority] int NOT NULL DEFAULT 0,
+    [ChargeQuantity] int NOT NULL DEFAULT 0,
+    [ChargeTaxID] bigint NOT NULL DEFAULT 0,
+    [TaxRate] float NOT NULL DEFAULT 0,
+    [Tax] float NOT NULL DEFAULT 0,
+    [ChargeTotal] float NOT NULL DEFAULT 0,
+    [ManualOverride] int NOT NULL DEFAULT 0,
+    [ChargeRate] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargeUOMID] bigint NOT NULL DEFAULT 0,
+    [ProductGroupID] bigint NOT NULL DEFAULT 0,
+    [LocalChargeTotal] float NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PurchaseOrderLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PurchaseOrderID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [QtyOrdered] float NOT NULL DEFAULT 0,
+    [ProductUOMID] bigint NOT NULL DEFAULT 0,
+    [SOHQtyOrdered] float NOT NULL DEFAULT 0,
+    [QtyConfirmed] float NOT NULL DEFAULT 0,
+    [SOHQtyConfirmed] float NOT NULL DEFAULT 0,
+    [QtyReceived] float NOT NULL DEFAULT 0,
+    [SOHQtyReceived] float NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NOT NULL DEFAULT '',
+    [OriginalDate] datetime NULL,
+    [ShippingDate] datetime NULL,
+    [LineStatusID] bigint NOT NULL DEFAULT 0,
+    [ETADate] datetime NULL,
+    [PurchaseCategoryID] bigint NOT NULL DEFAULT 0,
+    [CustomerOrderID] bigint NOT NULL DEFAULT 0,
+    [ManufactJobID] bigint NOT NULL DEFAULT 0,
+    [UnitCost] float NOT NULL DEFAULT 0,
+    [OrigUnitCost] float NOT NULL DEFAULT 0,
+    [OrigPurchaseOrderLineID] bigint NOT NULL DEFAULT 0,
+    [LineExtendedCost] float NOT NULL DEFAULT 0,
+    [Tax] float NOT NULL DEFAULT 0,
+    [LineTotal] float NOT NULL DEFAULT 0,
+    [TaxID] bigint NOT NULL DEFAULT 0,
+    [JobExtMovementID] bigint NOT NULL DEFAULT 0,
+    [LocalUnitCost] float NOT NULL DEFAULT 0,
+    [LocalExtendedCost] float NOT NULL DEFAULT 0,
+    [QtyBackOrder] float NOT NULL DEFAULT 0,
+    [ExciseID] bigint NOT NULL DEFAULT 0,
+    [ExciseUnit] float NOT NULL DEFAULT 0,
+    [ExciseRate] float NOT NULL DEFAULT 0,
+    [ManualPrice] int NOT NULL DEFAULT 0,
+    [BatchCardID] bigint NOT NULL DEFAULT 0,
+    [PromotionPriceID] bigint NOT NULL DEFAULT 0,
+    [PurchaseRequestLineID] bigint NOT NULL DEFAULT 0,
+    [PromoDiscValue] float NOT NULL DEFAULT 0,
+    [CurrentStockOnHand] float NOT NULL DEFAULT 0,
+    [ServiceJobID] bigint NOT NULL DEFAULT 0,
+    [LocalLandedUnitCost] decimal(18,6) NOT NULL DEFAULT 0,
+    [SalesOrderID] bigint NOT NULL DEFAULT 0,
+    [PackageTypeID] bigint NOT NULL DEFAULT 0,
+    [ImportDutyPct] float NOT NULL DEFAULT 0,
+    [PurchaseFreightPct] float NOT NULL DEFAULT 0,
+    [ImportDutyAmtLocal] float NOT NULL DEFAULT 0,
+    [PurchaseFreightAmtLocal] float NOT NULL DEFAULT 0,
+    [LineNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [SpecialPriceFlag] int NOT NULL DEFAULT 0,
+    [DiscountAmount] float NOT NULL DEFAULT 0,
+    [DiscountPerc] float NOT NULL DEFAULT 0,
+    [DiscountedUnitCost] float NOT NULL DEFAULT 0,
+    [ProductDesc] nvarchar(255) NOT NULL DEFAULT '',
+    [WarehouseStockOnHand] decimal(18,6) NOT NULL DEFAULT 0,
+    [Batched] int NOT NULL DEFAULT 0,
+    [GUID] nvarchar(50) NOT NULL DEFAULT '',
+    [StockOrderID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SalesOrder] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [OrderNo] nvarchar(255) NOT NULL DEFAULT '',
+    [BackOrderNo] nvarchar(255) NOT NULL DEFAULT '',
+    [CustomerReference] nvarchar(255) NOT NULL DEFAULT '',
+    [OrderDate] datetime NULL,
+    [CustomerID] bigint NOT NULL DEFAULT 0,
+    [ProspectID] bigint NOT NULL DEFAULT 0,
+    [EmployeeID] bigint NOT NULL DEFAULT 0,
+    [CustomerPickupFlag] int NOT NULL DEFAULT 0,
+    [DestinationID] bigint NOT NULL DEFAULT 0,
+    [DestinationManAddress] int NOT NULL DEFAULT 0,
+    [DestinationAddressID] bigint NOT NULL DEFAULT 0,
+    [DestinationAreaID] bigint NOT NULL DEFAULT 0,
+    [DestinationName] nvarchar(255) NOT NULL DEFAULT '',
+    [DestinationContactName] nvarchar(255) NOT NULL DEFAULT '',
+    [DestinationTelephoneNo] nvarchar(255) NOT NULL DEFAULT '',
+    [DeliveryDate] datetime NULL,
+    [DeliveryTimeFrom] datetime NULL,
+    [DeliveryTimeTo] datetime NULL,
+    [DeliveryFlag] int NOT NULL DEFAULT 0,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [DispatchBinID] bigint NOT NULL DEFAULT 0,
+    [OperationalStatusID] bigint NOT NULL DEFAULT 0,
+    [FinancialStatusID] bigint NOT NULL DEFAULT 0,
+    [OrderPrinted] int NOT NULL DEFAULT 0,
+    [DespatchDockedPrinted] int NOT NULL DEFAULT 0,
+    [SubTotal] float NOT NULL DEFAULT 0,
+    [TotalExtraCharges] float NOT NULL DEFAULT 0,
+    [Tax] float NOT NULL DEFAULT 0,
+    [TotalAmount] float NOT NULL DEFAULT 0,
+    [LocalSubTotal] float NOT NULL DEFAULT 0,
+    [LocalTotalExtraCharges] float NOT NULL DEFAULT 0,
+    [LocalTax] float NOT NULL DEFAULT 0,
+    [LocalTotalAmount] float NOT NULL DEFAULT 0,
+    [ExciseDutyAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [IsExciseExempt] int NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [ChargeZoneID] bigint NOT NULL DEFAULT 0,
+    [DeliveryRunID] bigint NOT NULL DEFAULT 0,
+    [DateEntered] datetime NULL,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [SalesmanID] bigint NOT NULL DEFAULT 0,
+    [SalesAreaID] bigint NOT NULL DEFAULT 0,
+    [TaxExemptFlag] int NOT NULL DEFAULT 0,
+    [TaxExempt] nvarchar(255) NOT NULL DEFAULT '',
+    [InvoiceID] bigint NOT NULL DEFAULT 0,
+    [CarrierID] bigint NOT NULL DEFAULT 0,
+    [CreditStock] int NOT NULL DEFAULT 0,
+    [IsDirectInvoice] int NOT NULL DEFAULT 0,
+    [IsCreditNote] int NOT NULL DEFAULT 0,
+    [QuoteID] bigint NOT NULL DEFAULT 0,
+    [CreditInvoiceID] bigint NOT NULL DEFAULT 0,
+    [CreditReasonID] bigint NOT NULL DEFAULT 0,
+    [Instructions] nvarchar(max) NOT NULL DEFAULT '',
+    [DespatchDate] datetime NULL,
+    [InvoiceDate] datetime NULL,
+    [TaxTypeID] bigint NOT NULL DEFAULT 0,
+    [SalesOrderID] bigint NOT NULL DEFAULT 0,
+    [AllowPartialBackorders] int NOT NULL DEFAULT 0,
+    [DeliveryRequired] int NOT NULL DEFAULT 0,
+    [AssignedToID] bigint NOT NULL DEFAULT 0,
+    [Operator] nvarchar(255) NOT NULL DEFAULT '',
+    [DespatchedByID] bigint NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NOT NULL DEFAULT '',
+    [NumField1] bigint NOT NULL DEFAULT 0,
+    [NumField2] bigint NOT NULL DEFAULT 0,
+    [FlagField1] int NOT NULL DEFAULT 0,
+    [FlagField2] int NOT NULL DEFAULT 0,
+    [ConsignmentReference] nvarchar(255) NOT NULL DEFAULT '',
+    [BulkPickSlipID] bigint NOT NULL DEFAULT 0,
+    [TextField1] nvarchar(255) NOT NULL DEFAULT '',
+    [TextField2] nvarchar(255) NOT NULL DEFAULT '',
+    [TextField3] nvarchar(255) NOT NULL DEFAULT '',
+    [SubcontractorID] bigint NOT NULL DEFAULT 0,
+    [TransportModeID] bigint NOT NULL DEFAULT 0,
+    [ReceiverPort] nvarchar(255) NOT NULL DEFAULT '',
+    [TotalCartons] decimal(18,6) NOT NULL DEFAULT 0,
+    [WeighbridgeDocket] nvarchar(255) NOT NULL DEFAULT '',
+    [IsImported] int NOT NULL DEFAULT 0,
+    [OrderTypeID] bigint NOT NULL DEFAULT 0,
+    [MFGWarehouseID] bigint NOT NULL DEFAULT 0,
+    [ProFormaInvoiceID] bigint NOT NULL DEFAULT 0,
+    [ExportedDate] datetime NULL,
+    [OrderChangedDate] datetime NULL,
+    [ManCustomerName] nvarchar(255) NOT NULL DEFAULT '',
+    [ManCustomerAddress] nvarchar(255) NOT NULL DEFAULT '',
+    [ManCustomerContact] nvarchar(255) NOT NULL DEFAULT '',
+    [MaxNumberUsed] int NOT NULL DEFAULT 0,
+    [ExternalConsignmentNo] nvarchar(255) NOT NULL DEFAULT '',
+    [OrderSourceID] bigint NOT NULL DEFAULT 0,
+    [IncotermID] bigint NOT NULL DEFAULT 0,
+    [IndentPurchaseOrderID] bigint NOT NULL DEFAULT 0,
+    [ExternalID] nvarchar(255) NOT NULL DEFAULT '',
+    [CurrencyID] bigint NOT NULL DEFAULT 0,
+    [ExchangeRate] decimal(18,6) NOT NULL DEFAULT 0,
+    [Reference] nvarchar(255) NOT NULL DEFAULT '',
+    [AllowReceiptByCarton] int NOT NULL DEFAULT 0,
+    [ActualDespatchDate] datetime NULL,
+    [StockReOrderID] bigint NOT NULL DEFAULT 0,
+    [WebUserID] bigint NOT NULL DEFAULT 0,
+    [ManCustAddressFlag] int NOT NULL DEFAULT 0,
+    [TemplateID] bigint NOT NULL DEFAULT 0,
+    [CarrierLabelFileName] nvarchar(255) NOT NULL DEFAULT '',
+    [BoxNumber] int NOT NULL DEFAULT 0,
+    [SourceID] bigint NOT NULL DEFAULT 0,
+    [ServiceID] bigint NOT NULL DEFAULT 0,
+    [OrderLinesTypeID] bigint NOT NULL DEFAULT 0,
+    [FreightCost] decimal(18,6) NOT NULL DEFAULT 0,
+    [IsTransfer] int NOT NULL DEFAULT 0,
+    [GUID] nvarchar(50) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [SalesOrderBulkSlip] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DateCreated] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [CustomerID] bigint NOT NULL DEFAULT 0,
+    [DateWanted] datetime NULL,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [PrintNumber] int NOT NULL DEFAULT 0,
+    [PrintNeededFlag] int NOT NULL DEFAULT 0,
+    [ManifestCounter] int NOT NULL DEFAULT 0,
+    [ShortPickFlag] int NOT NULL DEFAULT 0,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [WarehouseAreaID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [CarrierID] bigint NOT NULL DEFAULT 0,
+    [LinesTypeID] bigint NOT NULL DEFAULT 0,
+    [AssignedToID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [SlipNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [SalesOrderLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [QtyShipped] float NOT NULL DEFAULT 0,
+    [TaxID] bigint NOT NULL DEFAULT 0,
+    [LineNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [QtyOrdered] float NOT NULL DEFAULT 0,
+    [BackOrderQty] float NOT NULL DEFAULT 0,
+    [UnitPrice] decimal(18,6) NOT NULL DEFAULT 0,
+    [LineExtension] float NOT NULL DEFAULT 0,
+    [DiscountAmount] float NOT NULL DEFAULT 0,
+    [Tax] float NOT NULL DEFAULT 0,
+    [LineTotal] float NOT NULL DEFAULT 0,
+    [Comment] nvarchar(max) NOT NULL DEFAULT '',
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [DespatchDate] datetime NULL,
+    [SOHQtyShipped] float NOT NULL DEFAULT 0,
+    [SOHQtyOrdered] float NOT NULL DEFAULT 0,
+    [PurchaseOrderLineID] bigint NOT NULL DEFAULT 0,
+    [NonInventory] int NOT NULL DEFAULT 0,
+    [SalesOrderID] bigint NOT NULL DEFAULT 0,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [ProductUOMID] bigint NOT NULL DEFAULT 0,
+    [UnitCost] float NOT NULL DEFAULT 0,
+    [ExciseID] bigint NOT NULL DEFAULT 0,
+    [ExciseUnit] float NOT NULL DEFAULT 0,
+    [ExciseRate] float NOT NULL DEFAULT 0,
+    [TaxRate] float NOT NULL DEFAULT 0,
+    [SOHQuantity] float NOT NULL DEFAULT 0,
+    [DiscPercentage] float NOT NULL DEFAULT 0,
+    [UnitPriceInclTax] decimal(18,6) NOT NULL DEFAULT 0,
+    [ManualPrice] int NOT NULL DEFAULT 0,
+    [CataloguePrice] int NOT NULL DEFAULT 0,
+    [ManualCost] int NOT NULL DEFAULT 0,
+    [Tint] nvarchar(255) NOT NULL DEFAULT '',
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ExternalConsignmentReference] nvarchar(255) NOT NULL DEFAULT '',
+    [UnitPriceDiscPerc] decimal(18,6) NOT NULL DEFAULT 0,
+    [SystemPrice] decimal(18,6) NOT NULL DEFAULT 0,
+    [KiloPriced] int NOT NULL DEFAULT 0,
+    [TotalWeightEntered] int NOT NULL DEFAULT 0,
+    [TotalWeight] decimal(18,6) NOT NULL DEFAULT 0,
+    [PromotionPriceID] bigint NOT NULL DEFAULT 0,
+    [LineTypeID] bigint NOT NULL DEFAULT 0,
+    [LineCompleted] int NOT NULL DEFAULT 0,
+    [OrigSalesOrderLineID] bigint NOT NULL DEFAULT 0,
+    [ProductDesc] nvarchar(255) NOT NULL DEFAULT '',
+    [LocalUnitPrice] decimal(18,6) NOT NULL DEFAULT 0,
+    [LocalLineExtension] float NOT NULL DEFAULT 0,
+    [InvoiceLineID] bigint NOT NULL DEFAULT 0,
+    [ConsolidPickingSlipID] bigint NOT NULL DEFAULT 0,
+    [OnCostFreight] float NOT NULL DEFAULT 0,
+    [TotalVolume] decimal(18,6) NOT NULL DEFAULT 0,
+    [PricingEffectiveID] bigint NOT NULL DEFAULT 0,
+    [GUID] nvarchar(50) NOT NULL DEFAULT '',
+    [DGClassID] bigint NOT NULL DEFAULT 0,
+    [DGSubClassID] bigint NOT NULL DEFAULT 0,
+    [DGPackGroupID] bigint NOT NULL DEFAULT 0,
+    [DGUNIDNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [DGEPGNumber] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [StockOrder] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [OrderNo] nvarchar(255) NOT NULL DEFAULT '',
+    [PrincipalID] bigint NOT NULL DEFAULT 0,
+    [PrincipalManFlag] int NOT NULL DEFAULT 0,
+    [PrincipalSenderID] bigint NOT NULL DEFAULT 0,
+    [PrincipalAddressID] bigint NOT NULL DEFAULT 0,
+    [SupplierID] bigint NOT NULL DEFAULT 0,
+    [SupplierManFlag] int NOT NULL DEFAULT 0,
+    [SupplierAddressID] bigint NOT NULL DEFAULT 0,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [ReceiverManFlag] int NOT NULL DEFAULT 0,
+    [ReceiverAddressID] bigint NOT NULL DEFAULT 0,
+    [OrderDate] datetime NULL,
+    [DateWanted] datetime NULL,
+    [CustomerOrderID] bigint NOT NULL DEFAULT 0,
+    [OrderTypeID] bigint NOT NULL DEFAULT 0,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [PrintedFlag] int NOT NULL DEFAULT 0,
+    [CurrencyID] bigint NOT NULL DEFAULT 0,
+    [BuyExchangeRate] float NOT NULL DEFAULT 0,
+    [SellExchangeRate] float NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [FinancialStatusID] bigint NOT NULL DEFAULT 0,
+    [ETADate] datetime NULL,
+    [ReceiptDate] datetime NULL,
+    [ReceiptedByID] bigint NOT NULL DEFAULT 0,
+    [SubTotal] float NOT NULL DEFAULT 0,
+    [TotalExtraCharges] float NOT NULL DEFAULT 0,
+    [Tax] float NOT NULL DEFAULT 0,
+    [TotalAmount] float NOT NULL DEFAULT 0,
+    [ChargeZoneID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [DateEntered] datetime NULL,
+    [OverseasOrder] int NOT NULL DEFAULT 0,
+    [AssignedToID] bigint NOT NULL DEFAULT 0,
+    [ImportedFlag] int NOT NULL DEFAULT 0,
+    [RequiresPickup] int NOT NULL DEFAULT 0,
+    [BackOrderNo] nvarchar(255) NOT NULL DEFAULT '',
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ChargeTypeID] bigint NOT NULL DEFAULT 0,
+    [PrincipalName] nvarchar(255) NOT NULL DEFAULT '',
+    [PrincipalContact] nvarchar(255) NOT NULL DEFAULT '',
+    [PrincipalTelephone] nvarchar(255) NOT NULL DEFAULT '',
+    [PrincipalFax] nvarchar(255) NOT NULL DEFAULT '',
+    [SupplierName] nvarchar(255) NOT NULL DEFAULT '',
+    [SupplierContact] nvarchar(255) NOT NULL DEFAULT '',
+    [SupplierTelephone] nvarchar(255) NOT NULL DEFAULT '',
+    [SupplierFax] nvarchar(255) NOT NULL DEFAULT '',
+    [ReceiverName] nvarchar(255) NOT NULL DEFAULT '',
+    [ReceiverContact] nvarchar(255) NOT NULL DEFAULT '',
+    [ReceiverTelephone] nvarchar(255) NOT NULL DEFAULT '',
+    [AllowEarlyFlag] int NOT NULL DEFAULT 0,
+    [AllowPartialFlag] int NOT NULL DEFAULT 0,
+    [ShipVia] nvarchar(255) NOT NULL DEFAULT '',
+    [Reference] nvarchar(255) NOT NULL DEFAULT '',
+    [Instructions] nvarchar(max) NOT NULL DEFAULT '',
+    [OrderNotes] nvarchar(max) NOT NULL DEFAULT '',
+    [DeliveryDocketNo] nvarchar(255) NOT NULL DEFAULT '',
+    [ReceiptNotes] nvarchar(max) NOT NULL DEFAULT '',
+    [SupplierInvoiceNo] nvarchar(255) NOT NULL DEFAULT '',
+    [JobReference] nvarchar(255) NOT NULL DEFAULT '',
+    [CustomerReference] nvarchar(255) NOT NULL DEFAULT '',
+    [AllItemsScanned] int NOT NULL DEFAULT 0,
+    [IsStockReturn] int NOT NULL DEFAULT 0,
+    [CustomerDocRef] nvarchar(255) NOT NULL DEFAULT '',
+    [ReleaseForReceipt] int NOT NULL DEFAULT 0,
+    [CreatedFromCustomerOrder] int NOT NULL DEFAULT 0,
+    [ExternalOrderType] nvarchar(255) NOT NULL DEFAULT '',
+    [PrincipalWHCode] nvarchar(255) NOT NULL DEFAULT '',
+    [ExternalInvoiceStatus] nvarchar(255) NOT NULL DEFAULT '',
+    [UserDefined1] nvarchar(255) NOT NULL DEFAULT '',
+    [UserDefined2] nvarchar(255) NOT NULL DEFAULT '',
+    [UserDefined3] nvarchar(255) NOT NULL DEFAULT '',
+    [PickupNotificationSent] int NOT NULL DEFAULT 0,
+    [PickupDate] datetime NULL,
+    [HaveEmailedFlag] int NOT NULL DEFAULT 0,
+    [IsTransfer] int NOT NULL DEFAULT 0,
+    [GradeID] bigint NOT NULL DEFAULT 0,
+    [WebUserID] bigint NOT NULL DEFAULT 0,
+    [EDIResponsePrincipalWH] nvarchar(100) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [StockOrderExtraCharges] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockOrderID] bigint NOT NULL DEFAULT 0,
+    [ChargeID] bigint NOT NULL DEFAULT 0,
+    [ChargePriority] int NOT NULL DEFAULT 0,
+    [ChargeQuantity] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargeTaxID] bigint NOT NULL DEFAULT 0,
+    [TaxRate] float NOT NULL DEFAULT 0,
+    [Tax] float NOT NULL DEFAULT 0,
+    [ChargeTotal] float NOT NULL DEFAULT 0,
+    [ManualOverride] int NOT NULL DEFAULT 0,
+    [ChargeRate] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargeUOMID] bigint NOT NULL DEFAULT 0,
+    [ProductGroupID] bigint NOT NULL DEFAULT 0,
+    [AutoPopulated] int NOT NULL DEFAULT 0,
+    [Comment] nvarchar(max) NOT NULL DEFAULT '',
+    [AutoPopulatedByContext] int NOT NULL DEFAULT 0,
+    [AutoPopulatedLinkID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StockOrderLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockOrderID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [QtyOrdered] float NOT NULL DEFAULT 0,
+    [ProductUOMID] bigint NOT NULL DEFAULT 0,
+    [SOHQtyOrdered] float NOT NULL DEFAULT 0,
+    [QtyConfirmed] float NOT NULL DEFAULT 0,
+    [SOHQtyConfirmed] float NOT NULL DEFAULT 0,
+    [QtyReceived] float NOT NULL DEFAULT 0,
+    [SOHQtyReceived] float NOT NULL DEFAULT 0,
+    [OriginalDate] datetime NULL,
+    [ShippingDate] datetime NULL,
+    [LineStatusID] bigint NOT NULL DEFAULT 0,
+    [ETADate] datetime NULL,
+    [CustomerOrderID] bigint NOT NULL DEFAULT 0,
+    [UnitCost] float NOT NULL DEFAULT 0,
+    [JobNoID] bigint NOT NULL DEFAULT 0,
+    [OrigStockOrderLineID] bigint NOT NULL DEFAULT 0,
+    [ServiceQuantity] float NOT NULL DEFAULT 0,
+    [ServiceID] bigint NOT NULL DEFAULT 0,
+    [ServiceRate] float NOT NULL DEFAULT 0,
+    [FixedServiceAmount] float NOT NULL DEFAULT 0,
+    [ServiceUOMID] bigint NOT NULL DEFAULT 0,
+    [LineExtendedCost] float NOT NULL DEFAULT 0,
+    [Tax] float NOT NULL DEFAULT 0,
+    [LineTotal] float NOT NULL DEFAULT 0,
+    [TaxID] bigint NOT NULL DEFAULT 0,
+    [GMPurchaseOrderID] bigint NOT NULL DEFAULT 0,
+    [CustomerOrderedQty] decimal(18,6) NOT NULL DEFAULT 0,
+    [ManualOverride] int NOT NULL DEFAULT 0,
+    [UnitSell] float NOT NULL DEFAULT 0,
+    [ExternalHeight] float NOT NULL DEFAULT 0,
+    [ExternalWidth] float NOT NULL DEFAULT 0,
+    [ExternalLength] float NOT NULL DEFAULT 0,
+    [ExternalCubic] float NOT NULL DEFAULT 0,
+    [ExternalCustomerCode] nvarchar(255) NOT NULL DEFAULT '',
+    [ExternalWeight] float NOT NULL DEFAULT 0,
+    [IsReceiveZero] int NOT NULL DEFAULT 0,
+    [LineNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [Notes] nvarchar(max) NOT NULL DEFAULT '',
+    [ProductDesc] nvarchar(255) NOT NULL DEFAULT '',
+    [CustomerLineRef] nvarchar(255) NOT NULL DEFAULT '',
+    [CustomerOrderedProductCode] nvarchar(255) NOT NULL DEFAULT '',
+    [ExternalInvoiceNumber] nvarchar(255) NOT NULL DEFAULT '',
+    [CustomerPONumber] nvarchar(255) NOT NULL DEFAULT '',
+    [CustomerProductCode] nvarchar(255) NOT NULL DEFAULT '',
+    [CustomerLineNo] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [WMS_ConsolChargeDoc] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsolChargeID] bigint NOT NULL DEFAULT 0,
+    [DocumentID] bigint NOT NULL DEFAULT 0,
+    [DocumentType] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_ConsolChargeSummary] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ChargeTypeID] bigint NOT NULL DEFAULT 0,
+    [ProductGroupID] bigint NOT NULL DEFAULT 0,
+    [ChargeQuantity] float NOT NULL DEFAULT 0,
+    [UOMID] bigint NOT NULL DEFAULT 0,
+    [ChargeZoneID] bigint NOT NULL DEFAULT 0,
+    [LineTotal] float NOT NULL DEFAULT 0,
+    [ConsolChargeID] bigint NOT NULL DEFAULT 0,
+    [ChargeDate] datetime NULL,
+    [ChargeRate] float NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_PalletLoad] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [LoadNo] nvarchar(255) NOT NULL DEFAULT '',
+    [CustomerID] bigint NOT NULL DEFAULT 0,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [NumPallets] int NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL
+)
+GO
+
+CREATE TABLE [WMS_PalletLoadLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PalletLoadID] bigint NOT NULL DEFAULT 0,
+    [PackageID] bigint NOT NULL DEFAULT 0,
+    [SalesOrderLineID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_PalletTracking] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ReferenceTypeID] bigint NOT NULL DEFAULT 0,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [PalletTypeID] bigint NOT NULL DEFAULT 0,
+    [QtyIn] float NOT NULL DEFAULT 0,
+    [QtyOut] float NOT NULL DEFAULT 0,
+    [QtyExchange] float NOT NULL DEFAULT 0,
+    [PalletTransferNo] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
+CREATE TABLE [WMS_ServiceCharge] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ChargeTotal] float NOT NULL DEFAULT 0,
+    [Tax] float NOT NULL DEFAULT 0,
+    [SubTotal] decimal(18,6) NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NOT NULL DEFAULT '',
+    [ServiceChargeNo] nvarchar(255) NOT NULL DEFAULT '',
+    [CustomerReference] nvarchar(255) NOT NULL DEFAULT '',
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [ChargeDate] datetime NULL,
+    [Generated] int NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [InvoiceID] bigint NOT NULL DEFAULT 0,
+    [PrincipalID] bigint NOT NULL DEFAULT 0,
+    [DebtorID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_ServiceChargeLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Notes] nvarchar(max) NOT NULL DEFAULT '',
+    [ProductGroupID] bigint NOT NULL DEFAULT 0,
+    [LineTotal] float NOT NULL DEFAULT 0,
+    [Tax] float NOT NULL DEFAULT 0,
+    [UOMID] bigint NOT NULL DEFAULT 0,
+    [ChargeQuantity] float NOT NULL DEFAULT 0,
+    [ChargeRate] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargeTypeID] bigint NOT NULL DEFAULT 0,
+    [TaxID] bigint NOT NULL DEFAULT 0,
+    [ServiceChargeID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_StockDistribution] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [DocumentType] int NOT NULL DEFAULT 0,
+    [DocumentID] bigint NOT NULL DEFAULT 0,
+    [DocumentDate] datetime NULL,
+    [DistributedAmount] float NOT NULL DEFAULT 0,
+    [NeedsRedistributionFlag] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_WHArea] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AreaCode] nvarchar(255) NOT NULL DEFAULT '',
+    [Description] nvarchar(255) NOT NULL DEFAULT '',
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [TemperatureZoneID] bigint NOT NULL DEFAULT 0,
+    [PrincipalID] bigint NOT NULL DEFAULT 0,
+    [DGClassID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [WMS_WHArea_ML] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [WMS_WHAreaID] bigint NOT NULL DEFAULT 0,
+    [LanguageID] bigint NOT NULL DEFAULT 0,
+    [AreaCode] nvarchar(255) NOT NULL DEFAULT '',
+    [Description] nvarchar(255) NOT NULL DEFAULT ''
+)
+GO
+
 -- Warehouse: stock, bins, orders
 CREATE TABLE [WMS_BinLocation] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
@@ -3939,6 +5964,7 @@ CREATE TABLE [WMS_ProdWH] (
     [DateCreated] datetime NULL,
     [DateLastMovement] datetime NULL,
     [DateLastStocktake] datetime NULL,
+    [EstimatedLowStockDate] datetime NULL,
     [LastUpdated] datetime NULL,
     [Active] int NOT NULL DEFAULT 1
 )
@@ -4159,6 +6185,7 @@ CREATE TABLE [CustomerOrderLine] (
     [LineTotal] decimal(18,6) NOT NULL DEFAULT 0,
     [CustomerPONumber] nvarchar(100) NULL,
     [CustomerProductNumber] nvarchar(100) NULL,
+    [TransactionRequestID] bigint NOT NULL DEFAULT 0,
     [Comment] nvarchar(max) NULL
 )
 GO
@@ -4229,6 +6256,9 @@ CREATE TABLE [WMS_Package] (
     [InStocktake] int NOT NULL DEFAULT 0,
     [IsDespatched] int NOT NULL DEFAULT 0,
     [IsReserved] int NOT NULL DEFAULT 0,
+    [IsPrinted] int NOT NULL DEFAULT 0,
+    [DateDespatched] datetime NULL,
+    [DespatchedByID] bigint NOT NULL DEFAULT 0,
     [EnteredByID] bigint NOT NULL DEFAULT 0,
     [DateEntered] datetime NULL
 )
@@ -4266,6 +6296,1906 @@ INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTO
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3], [TextField4]) VALUES ('AUTO_NUMBER', 'STOCK_ADJUSTMENT', 'Stock adjustment', 8, 1, 'WMS_StockAdjustment', 'AdjustmentNo', 'ADJ', '')
 GO
 
+
+-- Product extras: descriptions, allergens, poison schedules, web and "has no" flags, locked products,
+-- supplier and customer product codes, product batches of documents, DG UN numbers, lab tests,
+-- principal defaults and pick method priorities.
+CREATE TABLE [ProductDescription] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NULL DEFAULT 0,
+    [ProductDescriptionTypeID] bigint NULL DEFAULT 0,
+    [FileTypeEnum] int NULL DEFAULT 0,
+    [FileContents] nvarchar(max) NULL,
+    [SEOTitle] nvarchar(255) NULL,
+    [SEODescription] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [ProductAllergen] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NULL DEFAULT 0,
+    [AllergenID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ProductHasNo] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NULL DEFAULT 0,
+    [HasNoID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ProductPoisonSchedule] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PoisonScheduleID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ProductWebsite] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NULL DEFAULT 0,
+    [WebsiteID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [LockedProducts] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NULL DEFAULT 0,
+    [SenderReceiverID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_SupplierProduct] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NULL DEFAULT 0,
+    [SupplierID] bigint NULL DEFAULT 0,
+    [ProductCode] nvarchar(255) NULL,
+    [ProductDescription] nvarchar(255) NULL,
+    [CurrentPrice] decimal(18,6) NULL DEFAULT 0,
+    [CurrentDate] datetime NULL,
+    [CurCurrencyID] bigint NULL DEFAULT 0,
+    [PreviousPrice] decimal(18,6) NULL DEFAULT 0,
+    [PreviousDate] datetime NULL,
+    [PrevCurrencyID] bigint NULL DEFAULT 0,
+    [Ranking] int NULL DEFAULT 0,
+    [MinOrderQty] decimal(18,6) NULL DEFAULT 0,
+    [OrderMultiple] decimal(18,6) NULL DEFAULT 0,
+    [FreightDetails] nvarchar(max) NULL,
+    [Comments] nvarchar(max) NULL,
+    [Active] int NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [UOMID] bigint NULL DEFAULT 0,
+    [LeadTime] bigint NULL DEFAULT 0,
+    [ApprovalStatusID] bigint NULL DEFAULT 0,
+    [ApprovedDate] datetime NULL,
+    [ReviewDate] datetime NULL,
+    [ApprovalNotes] nvarchar(max) NULL,
+    [DelivMo] int NULL DEFAULT 0,
+    [DelivTu] int NULL DEFAULT 0,
+    [DelivWe] int NULL DEFAULT 0,
+    [DelivTh] int NULL DEFAULT 0,
+    [DelivFr] int NULL DEFAULT 0,
+    [DelivSa] int NULL DEFAULT 0,
+    [DelivSu] int NULL DEFAULT 0,
+    [DirectDelivery] int NULL DEFAULT 0,
+    [TariffCode] nvarchar(255) NULL,
+    [ImportDutyPct] decimal(18,6) NULL DEFAULT 0,
+    [PurchaseFreightPct] decimal(18,6) NULL DEFAULT 0,
+    [Barcode] nvarchar(255) NULL,
+    [DirectDeliveryFlag] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_CustomerProduct] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductCode] nvarchar(255) NULL,
+    [ProductDescription] nvarchar(255) NULL,
+    [ProductID] bigint NULL DEFAULT 0,
+    [CustomerID] bigint NULL DEFAULT 0,
+    [Comments] nvarchar(max) NULL,
+    [Active] int NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [MinTrolleyLevel] int NULL DEFAULT 0,
+    [ShowOnWebFlag] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_RecentOrderedProd] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_ProductBatch] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DocumentType] int NULL DEFAULT 0,
+    [DocumentID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [DocumentLineID] bigint NULL DEFAULT 0,
+    [Quantity] decimal(18,6) NULL DEFAULT 0,
+    [GradeID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [AuthorisedUserID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [DG_UNIDInfo] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [UNIDText] nvarchar(max) NULL,
+    [DGClassID] int NULL DEFAULT 0,
+    [DGClassText] nvarchar(max) NULL,
+    [DGProperShippingDescription] nvarchar(255) NULL,
+    [Active] int NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0,
+    [EPGDocumentID] bigint NULL DEFAULT 0,
+    [Threshold] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [QA_ProductLabTest] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NULL DEFAULT 0,
+    [LabTestID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_PrincipalDefault] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [ProductGroupID] bigint NULL DEFAULT 0,
+    [StockOrderChargingUOM] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_PrincipalProdFieldDefault] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [FieldID] bigint NULL DEFAULT 0,
+    [ValueID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PickMethodPriority] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PickMethodID] bigint NULL DEFAULT 0,
+    [PickMethodEnum] int NULL DEFAULT 0,
+    [Ranking] int NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0
+)
+GO
+
+-- Bins and stock: bin restrictions, product bin ranges and pick faces, receipts of stock into bins
+-- (FIFO) and their transactions, revaluations, valuations, storage charge snapshots, targets,
+-- trolleys and minimum sales orders.
+CREATE TABLE [WMS_BinLocationAllergen] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [AllergenID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_BinLocationDGClass] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [DGClassID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_BinLocationPoison] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [PoisonScheduleID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_ProdWHBinRange] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductWarehouseID] bigint NULL DEFAULT 0,
+    [Ranking] int NULL DEFAULT 0,
+    [BinLocationFromID] bigint NULL DEFAULT 0,
+    [BinLocationToID] bigint NULL DEFAULT 0,
+    [MinStockLevel] decimal(18,6) NULL DEFAULT 0,
+    [MaxStockLevel] decimal(18,6) NULL DEFAULT 0,
+    [ReplenishMethodID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_ProdWHPickFace] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductWarehouseID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [MinQuantity] decimal(18,6) NULL DEFAULT 0,
+    [MaxQuantity] decimal(18,6) NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0,
+    [Active] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_ProdWHBatchBinReceipt] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ReferenceTypeID] bigint NULL DEFAULT 0,
+    [ReferenceID] bigint NULL DEFAULT 0,
+    [ReceiptDate] datetime NULL,
+    [SOHQty] decimal(18,6) NULL DEFAULT 0,
+    [ProdWHBatchBinID] bigint NULL DEFAULT 0,
+    [NegativeReceiptFlag] int NULL DEFAULT 0,
+    [ReferenceDetailLineID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_ProdWHBatchBinReceiptTransaction] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProdWHBatchBinReceiptID] bigint NULL DEFAULT 0,
+    [StockTransactionID] bigint NULL DEFAULT 0,
+    [SOHQty] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_ReceiptTransaction] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ReceiptID] bigint NULL DEFAULT 0,
+    [DocumentDate] datetime NULL,
+    [TransactionDate] datetime NULL,
+    [TransactionQty] decimal(18,6) NULL DEFAULT 0,
+    [TransactionType] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_StockRevaluation] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NULL DEFAULT 0,
+    [PrevCostPrice] decimal(18,6) NULL DEFAULT 0,
+    [UpdatedBy] bigint NULL DEFAULT 0,
+    [UpdatedDate] datetime NULL,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [SOHQty] decimal(18,6) NULL DEFAULT 0,
+    [NewCostPrice] decimal(18,6) NULL DEFAULT 0,
+    [PurchaseOrderID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_StockValuation] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Lastupdated] datetime NULL,
+    [UpdatedByID] bigint NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [ValuationDate] datetime NULL,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [StocktakeID] bigint NULL DEFAULT 0,
+    [ExportedFlag] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_StockValuationDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockValuationID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [SOHQty] decimal(18,6) NULL DEFAULT 0,
+    [WIPQty] decimal(18,6) NULL DEFAULT 0,
+    [UnitCost] decimal(18,6) NULL DEFAULT 0,
+    [ListPrice] decimal(18,6) NULL DEFAULT 0,
+    [ReceiptDate] datetime NULL
+)
+GO
+
+CREATE TABLE [WMS_StockValuationBatchBin] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockValuationID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [GradeID] bigint NULL DEFAULT 0,
+    [Serial_Batch] nvarchar(255) NULL,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [SOHQty] decimal(18,6) NULL DEFAULT 0,
+    [ReceiptDate] datetime NULL,
+    [WarehouseID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_StockSnapshotPrincipal] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockSnapshotID] bigint NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [GeneratedDate] datetime NULL,
+    [ReceiverID] bigint NULL DEFAULT 0,
+    [TotalDGPalletsCalc] decimal(18,6) NULL DEFAULT 0,
+    [TotalDGPalletsActual] decimal(18,6) NULL DEFAULT 0,
+    [TotalNonDGPalletsCalc] decimal(18,6) NULL DEFAULT 0,
+    [TotalNonDGPalletsActual] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_StockSnapshotDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NULL DEFAULT 0,
+    [StockSnapshotID] bigint NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [ChargeDate] datetime NULL,
+    [SOHQty] decimal(18,6) NULL DEFAULT 0,
+    [DGFlag] int NULL DEFAULT 0,
+    [ProductGroupID] bigint NULL DEFAULT 0,
+    [Storage_UOMID] bigint NULL DEFAULT 0,
+    [ReceiptDate] datetime NULL,
+    [PalletTypeID] bigint NULL DEFAULT 0,
+    [Volume] decimal(18,6) NULL DEFAULT 0,
+    [Serial_Batch] nvarchar(255) NULL,
+    [UOMID] bigint NULL DEFAULT 0,
+    [ReceiverID] bigint NULL DEFAULT 0,
+    [DespatchSOHQty] decimal(18,6) NULL DEFAULT 0,
+    [CalcPallets] decimal(18,6) NULL DEFAULT 0,
+    [DespatchPallets] decimal(18,6) NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_StockSnapshotDetailPackage] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PackageID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [StockSnapshotID] bigint NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [ChargeDate] datetime NULL
+)
+GO
+
+CREATE TABLE [WMS_StockSnapshotSummary] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockSnapshotID] bigint NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [ChargePallets] decimal(18,6) NULL DEFAULT 0,
+    [ProductGroupID] bigint NULL DEFAULT 0,
+    [PalletTypeID] bigint NULL DEFAULT 0,
+    [ChargeDate] datetime NULL,
+    [SOHQuantity] decimal(18,6) NULL DEFAULT 0,
+    [TotalCubic] decimal(18,6) NULL DEFAULT 0,
+    [DGStorageFlag] int NULL DEFAULT 0,
+    [UOMID] bigint NULL DEFAULT 0,
+    [ReceiverID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [Pallets] decimal(18,6) NULL DEFAULT 0,
+    [DespPallets] decimal(18,6) NULL DEFAULT 0,
+    [DespChargePallets] decimal(18,6) NULL DEFAULT 0,
+    [BinClassID] bigint NULL DEFAULT 0,
+    [BinCount] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_StockSnapshotExtraCharge] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockSnapshotID] bigint NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [SOHQuantity] decimal(18,6) NULL DEFAULT 0,
+    [ChargeDate] datetime NULL,
+    [UOMID] bigint NULL DEFAULT 0,
+    [TotalCubic] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_StocksnapshotPalletRental] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockSnapshotID] bigint NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [PalletTypeID] bigint NULL DEFAULT 0,
+    [SOHQuantity] decimal(18,6) NULL DEFAULT 0,
+    [ChargeDate] datetime NULL
+)
+GO
+
+CREATE TABLE [WMS_StockSnapshotTransaction] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockSnapshotID] bigint NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [Serial_Batch] nvarchar(255) NULL,
+    [GradeID] bigint NULL DEFAULT 0,
+    [Qty] decimal(18,6) NULL DEFAULT 0,
+    [TransactionDate] datetime NULL,
+    [TransactionType] int NULL DEFAULT 0,
+    [ReferenceID] bigint NULL DEFAULT 0,
+    [UserID] bigint NULL DEFAULT 0,
+    [ReasonID] bigint NULL DEFAULT 0,
+    [UOMID] bigint NULL DEFAULT 0,
+    [TransactionQty] decimal(18,6) NULL DEFAULT 0,
+    [DocumentDate] datetime NULL,
+    [UseByDate] datetime NULL,
+    [MFGDate] datetime NULL,
+    [Reference] nvarchar(255) NULL,
+    [PackageID] bigint NULL DEFAULT 0,
+    [ReferenceDetailLineID] bigint NULL DEFAULT 0,
+    [NonTraceSerialBatch] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [WMS_WarehouseTargets] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [TargetMonth] int NULL DEFAULT 0,
+    [AvgPerSale] decimal(18,6) NULL DEFAULT 0,
+    [ItemsPerTxn] decimal(18,6) NULL DEFAULT 0,
+    [StoreTarget] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_Trolley] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AddressID] bigint NULL DEFAULT 0,
+    [RequiresCreditNote] int NULL DEFAULT 0,
+    [SerialNo] nvarchar(255) NULL,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [DebtorID] bigint NULL DEFAULT 0,
+    [ReceiverID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [Capacity] decimal(18,6) NULL DEFAULT 0,
+    [CurrentLevel] decimal(18,6) NULL DEFAULT 0,
+    [Active] int NULL DEFAULT 0,
+    [SalesOrderID] bigint NULL DEFAULT 0,
+    [LastChecked] datetime NULL,
+    [RequiresLastRead] int NULL DEFAULT 0,
+    [ReturnConsignmentID] bigint NULL DEFAULT 0,
+    [TrolleyProductID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_MinSalesOrder] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CustomerGroupID] bigint NULL DEFAULT 0,
+    [CustomerID] bigint NULL DEFAULT 0,
+    [ProductGroupID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [Quantity] decimal(18,6) NULL DEFAULT 0,
+    [Multiple] decimal(18,6) NULL DEFAULT 0,
+    [Value] decimal(18,6) NULL DEFAULT 0,
+    [Weight] decimal(18,6) NULL DEFAULT 0,
+    [EffectiveFrom] datetime NULL,
+    [EffectiveTo] datetime NULL,
+    [Active] int NULL DEFAULT 0
+)
+GO
+
+-- Packages: package numbers, their lines, and the packages of each kind of order.
+CREATE TABLE [WMS_PackageNumber] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PackageNumber] nvarchar(255) NULL,
+    [BarCode] nvarchar(255) NULL,
+    [PackageTypeID] bigint NULL DEFAULT 0,
+    [StatusID] bigint NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [PrefixID] bigint NULL DEFAULT 0,
+    [ReservedUserID] bigint NULL DEFAULT 0,
+    [CreatedBy] bigint NULL DEFAULT 0,
+    [CreatedDate] datetime NULL
+)
+GO
+
+CREATE TABLE [WMS_PackageLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [Quantity] decimal(18,6) NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [GradeID] bigint NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [OrigQuantity] decimal(18,6) NULL DEFAULT 0,
+    [ChildPackageID] bigint NULL DEFAULT 0,
+    [StockNotesID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [CustomerOrderPackage] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CustomerOrderID] bigint NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [CreatedAfterDespatch] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StockOrderPackage] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockOrderID] bigint NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PurchaseOrderPackage] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PurchaseOrderID] bigint NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SalesOrderPackage] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SalesOrderID] bigint NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [CreatedAfterDespatch] int NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [Quantity] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StockMovementPackage] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockMovementID] bigint NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [FromBinLocationID] bigint NULL DEFAULT 0,
+    [ToBinLocationID] bigint NULL DEFAULT 0,
+    [ToBinCode] nvarchar(255) NULL,
+    [ToBinDesc] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [OrderShipmentDetailLabel] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [OrderShipmentDetailID] bigint NULL DEFAULT 0,
+    [ItemNo] int NULL DEFAULT 0,
+    [Barcode] nvarchar(255) NULL,
+    [BarcodeFormatEnum] int NULL DEFAULT 0
+)
+GO
+
+-- Customer orders: bulk pick slips, the change log, import exceptions and the PDA's repick queue.
+CREATE TABLE [CustomerOrderBulkSlip] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AssignedToID] bigint NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [DateRequired] datetime NULL,
+    [LabelsVerifiedFlag] int NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0,
+    [ManifestCounter] int NULL DEFAULT 0,
+    [ManifestID] bigint NULL DEFAULT 0,
+    [ManualLabelVerifyFlag] int NULL DEFAULT 0,
+    [OrderDate] datetime NULL,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [PrintAscendingFlag] int NULL DEFAULT 0,
+    [PrintNeededFlag] int NULL DEFAULT 0,
+    [ReceiverID] bigint NULL DEFAULT 0,
+    [ShortLabelVerifyFlag] int NULL DEFAULT 0,
+    [ShortPickFlag] int NULL DEFAULT 0,
+    [SlipNumber] nvarchar(255) NULL,
+    [StatusID] bigint NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [LabelsVerifiedByUserID] bigint NULL DEFAULT 0,
+    [LabelsVerifiedDateTime] datetime NULL
+)
+GO
+
+CREATE TABLE [CustomerOrderChangeLog] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ChangedFieldID] bigint NULL DEFAULT 0,
+    [CustomerOrderID] bigint NULL DEFAULT 0,
+    [DateSent] datetime NULL,
+    [DateUpdated] datetime NULL,
+    [ReasonID] bigint NULL DEFAULT 0,
+    [UserID] bigint NULL DEFAULT 0,
+    [ValueAfter] nvarchar(255) NULL,
+    [ValueBefore] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [CustomerOrderImportExceptions] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CustomerOrderID] bigint NULL DEFAULT 0,
+    [CustomerOrderImportExceptionTypeID] bigint NULL DEFAULT 0,
+    [ErrorMessage] nvarchar(max) NULL,
+    [FileName] nvarchar(255) NULL,
+    [IsExceptionCleared] int NULL DEFAULT 0,
+    [LogWhen] datetime NULL,
+    [RawDataLine] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [PDA_RepickQueue] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CustomerOrderID] bigint NULL DEFAULT 0,
+    [WhenLogged] datetime NULL
+)
+GO
+
+-- Stock orders (receipts): batch lines, answers to receipt questions, photos, import exceptions,
+-- pre-planning. StockOrderBatch, which the pick slip joins, is the stock orders' batch lines.
+CREATE TABLE [StockOrderBatchDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockOrderID] bigint NULL DEFAULT 0,
+    [StockOrderLineID] bigint NULL DEFAULT 0,
+    [QtyOrdered] decimal(18,6) NULL DEFAULT 0,
+    [SOHQtyOrdered] decimal(18,6) NULL DEFAULT 0,
+    [QtyReceived] decimal(18,6) NULL DEFAULT 0,
+    [SOHQtyReceived] decimal(18,6) NULL DEFAULT 0,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [SerialBatch] nvarchar(255) NULL,
+    [Notes] nvarchar(max) NULL,
+    [GradeID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [QtyBackOrder] decimal(18,6) NULL DEFAULT 0,
+    [QtyConfirmed] decimal(18,6) NULL DEFAULT 0,
+    [SOHQtyConfirmed] decimal(18,6) NULL DEFAULT 0,
+    [UnitCost] decimal(18,6) NULL DEFAULT 0,
+    [ScannedFlag] int NULL DEFAULT 0,
+    [PDAQtyReceived] decimal(18,6) NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [IncludeSlipSheet] int NULL DEFAULT 0,
+    [StockNotesID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE VIEW [StockOrderBatch] AS SELECT * FROM [StockOrderBatchDetail]
+GO
+
+CREATE TABLE [StockOrderAnswer] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockOrderID] bigint NULL DEFAULT 0,
+    [StockOrderLineID] bigint NULL DEFAULT 0,
+    [StockOrderBatchDetailID] bigint NULL DEFAULT 0,
+    [QuestionID] bigint NULL DEFAULT 0,
+    [DisplayOrder] int NULL DEFAULT 0,
+    [AnswerTime] datetime NULL,
+    [AnswerType] int NULL DEFAULT 0,
+    [TextAnswer] nvarchar(255) NULL,
+    [NumericAnswer] decimal(18,6) NULL DEFAULT 0,
+    [EnteredByID] bigint NULL DEFAULT 0,
+    [EnteredByDate] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [IncorrectAnswer] bit NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StockOrderPhoto] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PDAUID] nvarchar(255) NULL,
+    [StockOrderID] bigint NULL DEFAULT 0,
+    [StockOrderLineID] bigint NULL DEFAULT 0,
+    [FileName] nvarchar(255) NULL,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0,
+    [StockOrderAnswerID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StockOrderImportExceptions] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockOrderID] bigint NULL DEFAULT 0,
+    [IsExceptionCleared] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StockOrderPrePlanning] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockOrderLineID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [Qty] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+-- Purchase orders: batch lines, answers, cost details and their templates, instructions, lab tests,
+-- and the creditor invoices matched to them.
+CREATE TABLE [PurchaseOrderBatchDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PurchaseOrderID] bigint NULL DEFAULT 0,
+    [PurchaseOrderLineID] bigint NULL DEFAULT 0,
+    [QtyOrdered] decimal(18,6) NULL DEFAULT 0,
+    [SOHQtyOrdered] decimal(18,6) NULL DEFAULT 0,
+    [QtyReceived] decimal(18,6) NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [GradeID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [QtyBackOrder] decimal(18,6) NULL DEFAULT 0,
+    [QtyConfirmed] decimal(18,6) NULL DEFAULT 0,
+    [SOHQtyConfirmed] decimal(18,6) NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [UnitCost] decimal(18,6) NULL DEFAULT 0,
+    [PDAQtyReceived] decimal(18,6) NULL DEFAULT 0,
+    [SOHQtyReceived] decimal(18,6) NULL DEFAULT 0,
+    [StockOrderLineID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [StockNotesID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PurchaseOrderAnswer] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PurchaseOrderID] bigint NULL DEFAULT 0,
+    [PurchaseOrderBatchDetailID] bigint NULL DEFAULT 0,
+    [QuestionID] bigint NULL DEFAULT 0,
+    [NumericAnswer] decimal(18,6) NULL DEFAULT 0,
+    [TextAnswer] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [PurchaseOrderCostDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PurchaseOrderID] bigint NULL DEFAULT 0,
+    [PurchaseOrderLineID] bigint NULL DEFAULT 0,
+    [PurchaseCostID] bigint NULL DEFAULT 0,
+    [PurchaseCostMethodID] bigint NULL DEFAULT 0,
+    [CostMethodENum] int NULL DEFAULT 0,
+    [CostLevel] int NULL DEFAULT 0,
+    [CostBasis] decimal(18,6) NULL DEFAULT 0,
+    [Rate1] decimal(18,6) NULL DEFAULT 0,
+    [Rate1IsPercent] int NULL DEFAULT 0,
+    [Rate2Multiply] decimal(18,6) NULL DEFAULT 0,
+    [Rate3Divide] decimal(18,6) NULL DEFAULT 0,
+    [CostResult] decimal(18,6) NULL DEFAULT 0,
+    [Active] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PurchaseOrderCostDetailTemplate] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NULL DEFAULT 0,
+    [SupplierID] bigint NULL DEFAULT 0,
+    [IncotermID] bigint NULL DEFAULT 0,
+    [PurchaseCostID] bigint NULL DEFAULT 0,
+    [Rate1] decimal(18,6) NULL DEFAULT 0,
+    [Rate1IsPercent] int NULL DEFAULT 0,
+    [Rate2Multiply] decimal(18,6) NULL DEFAULT 0,
+    [Rate3Divide] decimal(18,6) NULL DEFAULT 0,
+    [Active] int NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [UpdatedByID] bigint NULL DEFAULT 0,
+    [OrderTypeID] bigint NULL DEFAULT 0,
+    [PackageTypeID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PurchaseOrderInstruction] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [Active] int NULL DEFAULT 0,
+    [Sorting] int NULL DEFAULT 0,
+    [IsDefault] int NULL DEFAULT 0,
+    [Instruction] nvarchar(255) NULL,
+    [CreatedBy] bigint NULL DEFAULT 0,
+    [CreateDate] datetime NULL,
+    [UpdatedBy] bigint NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [IsAutoPrint] int NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [PrintPosition] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PurchaseOrderLabTest] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PurchaseOrderLineID] bigint NULL DEFAULT 0,
+    [TestID] bigint NULL DEFAULT 0,
+    [QtyOrdered] decimal(18,6) NULL DEFAULT 0,
+    [UnitCost] decimal(18,6) NULL DEFAULT 0,
+    [ExtCost] decimal(18,6) NULL DEFAULT 0,
+    [TaxAmount] decimal(18,6) NULL DEFAULT 0,
+    [TaxID] bigint NULL DEFAULT 0,
+    [PurchaseCategoryID] bigint NULL DEFAULT 0,
+    [LineTotal] decimal(18,6) NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [ManualPrice] int NULL DEFAULT 0,
+    [QtyReceived] decimal(18,6) NULL DEFAULT 0,
+    [QtyBackOrder] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_CreditorInvoicePurchaseOrder] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Amount] decimal(18,6) NULL DEFAULT 0,
+    [CreditorInvoiceID] bigint NULL DEFAULT 0,
+    [PurchaseOrderID] bigint NULL DEFAULT 0
+)
+GO
+
+-- Sales orders: quotes and templates (their lines share the order lines' SQL), batch lines, bulk
+-- slip delivery runs, extra charges, import exceptions, line audit, template schedules, point of
+-- sale, cash receipts of sales, employees.
+CREATE TABLE [SalesOrder_Quote] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [FinancialStatusID] bigint NULL DEFAULT 0,
+    [SalesOrderID] bigint NULL DEFAULT 0,
+    [OrderNo] nvarchar(255) NULL,
+    [BackOrderNo] nvarchar(255) NULL,
+    [OrderDate] datetime NULL,
+    [CustomerID] bigint NULL DEFAULT 0,
+    [ProspectID] bigint NULL DEFAULT 0,
+    [EmployeeID] bigint NULL DEFAULT 0,
+    [CustomerReference] nvarchar(255) NULL,
+    [Reference] nvarchar(255) NULL,
+    [CustomerPickupFlag] int NULL DEFAULT 0,
+    [DestinationID] bigint NULL DEFAULT 0,
+    [DestinationManAddress] int NULL DEFAULT 0,
+    [DestinationName] nvarchar(255) NULL,
+    [DestinationAddressID] bigint NULL DEFAULT 0,
+    [DestinationContactName] nvarchar(255) NULL,
+    [DestinationTelephoneNo] nvarchar(255) NULL,
+    [DestinationAreaID] bigint NULL DEFAULT 0,
+    [DeliveryFlag] int NULL DEFAULT 0,
+    [DeliveryDate] datetime NULL,
+    [DeliveryTimeFrom] datetime NULL,
+    [DeliveryTimeTo] datetime NULL,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [DispatchBinID] bigint NULL DEFAULT 0,
+    [OperationalStatusID] bigint NULL DEFAULT 0,
+    [Instructions] nvarchar(max) NULL,
+    [OrderPrinted] int NULL DEFAULT 0,
+    [DespatchDockedPrinted] int NULL DEFAULT 0,
+    [AllowPartialBackorders] int NULL DEFAULT 0,
+    [Operator] nvarchar(255) NULL,
+    [SubTotal] decimal(18,6) NULL DEFAULT 0,
+    [LocalSubTotal] decimal(18,6) NULL DEFAULT 0,
+    [TotalExtraCharges] decimal(18,6) NULL DEFAULT 0,
+    [LocalTotalExtraCharges] decimal(18,6) NULL DEFAULT 0,
+    [Tax] decimal(18,6) NULL DEFAULT 0,
+    [LocalTax] decimal(18,6) NULL DEFAULT 0,
+    [TotalAmount] decimal(18,6) NULL DEFAULT 0,
+    [LocalTotalAmount] decimal(18,6) NULL DEFAULT 0,
+    [ExciseDutyAmount] decimal(18,6) NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0,
+    [ChargeZoneID] bigint NULL DEFAULT 0,
+    [DeliveryRunID] bigint NULL DEFAULT 0,
+    [ConsignmentReference] nvarchar(255) NULL,
+    [DateEntered] datetime NULL,
+    [EnteredByID] bigint NULL DEFAULT 0,
+    [SalesmanID] bigint NULL DEFAULT 0,
+    [SalesAreaID] bigint NULL DEFAULT 0,
+    [TaxExemptFlag] int NULL DEFAULT 0,
+    [TaxExempt] nvarchar(255) NULL,
+    [CarrierID] bigint NULL DEFAULT 0,
+    [IsDirectInvoice] int NULL DEFAULT 0,
+    [IsCreditNote] int NULL DEFAULT 0,
+    [CreditStock] int NULL DEFAULT 0,
+    [CreditInvoiceID] bigint NULL DEFAULT 0,
+    [CreditReasonID] bigint NULL DEFAULT 0,
+    [DespatchDate] datetime NULL,
+    [InvoiceDate] datetime NULL,
+    [TaxTypeID] bigint NULL DEFAULT 0,
+    [DeliveryRequired] int NULL DEFAULT 0,
+    [NumField1] bigint NULL DEFAULT 0,
+    [NumField2] bigint NULL DEFAULT 0,
+    [TextField1] nvarchar(255) NULL,
+    [TextField2] nvarchar(255) NULL,
+    [TextField3] nvarchar(255) NULL,
+    [FlagField1] int NULL DEFAULT 0,
+    [FlagField2] int NULL DEFAULT 0,
+    [SubcontractorID] bigint NULL DEFAULT 0,
+    [TransportModeID] bigint NULL DEFAULT 0,
+    [InvoiceID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SalesOrderLine_Quote] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SalesOrderID] bigint NULL DEFAULT 0,
+    [LineNumber] nvarchar(255) NULL,
+    [LineTypeID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [ProductUOMID] bigint NULL DEFAULT 0,
+    [QtyOrdered] decimal(18,6) NULL DEFAULT 0,
+    [SOHQtyOrdered] decimal(18,6) NULL DEFAULT 0,
+    [QtyShipped] decimal(18,6) NULL DEFAULT 0,
+    [SOHQtyShipped] decimal(18,6) NULL DEFAULT 0,
+    [BackOrderQty] decimal(18,6) NULL DEFAULT 0,
+    [LineCompleted] int NULL DEFAULT 0,
+    [UnitCost] decimal(18,6) NULL DEFAULT 0,
+    [TaxID] bigint NULL DEFAULT 0,
+    [ExciseID] bigint NULL DEFAULT 0,
+    [ExciseUnit] decimal(18,6) NULL DEFAULT 0,
+    [ExciseRate] decimal(18,6) NULL DEFAULT 0,
+    [TaxRate] decimal(18,6) NULL DEFAULT 0,
+    [Tax] decimal(18,6) NULL DEFAULT 0,
+    [LineTotal] decimal(18,6) NULL DEFAULT 0,
+    [LineExtension] decimal(18,6) NULL DEFAULT 0,
+    [LocalLineExtension] decimal(18,6) NULL DEFAULT 0,
+    [Comment] nvarchar(max) NULL,
+    [Tint] nvarchar(255) NULL,
+    [InvoiceLineID] bigint NULL DEFAULT 0,
+    [ConsolidPickingSlipID] bigint NULL DEFAULT 0,
+    [SOHQuantity] decimal(18,6) NULL DEFAULT 0,
+    [DiscPercentage] decimal(18,6) NULL DEFAULT 0,
+    [DiscountAmount] decimal(18,6) NULL DEFAULT 0,
+    [UnitPrice] decimal(18,6) NULL DEFAULT 0,
+    [LocalUnitPrice] decimal(18,6) NULL DEFAULT 0,
+    [DespatchDate] datetime NULL,
+    [ManualPrice] int NULL DEFAULT 0,
+    [CataloguePrice] int NULL DEFAULT 0,
+    [UnitPriceInclTax] decimal(18,6) NULL DEFAULT 0,
+    [ProductDesc] nvarchar(255) NULL,
+    [PromotionPriceID] bigint NULL DEFAULT 0,
+    [KiloPriced] int NULL DEFAULT 0,
+    [TotalWeightEntered] int NULL DEFAULT 0,
+    [PricingEffectiveID] bigint NULL DEFAULT 0,
+    [OnCostFreight] decimal(18,6) NULL DEFAULT 0,
+    [TotalWeight] decimal(18,6) NULL DEFAULT 0,
+    [TotalVolume] decimal(18,6) NULL DEFAULT 0,
+    [ManualCost] int NULL DEFAULT 0,
+    [UnitPriceDiscPerc] decimal(18,6) NULL DEFAULT 0,
+    [SystemPrice] decimal(18,6) NULL DEFAULT 0,
+    [PromoDiscValue] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SalesOrder_Template] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [OrderNo] nvarchar(255) NULL,
+    [CustomerID] bigint NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [IsCreditNote] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SalesOrderLine_Template] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SalesOrderID] bigint NULL DEFAULT 0,
+    [LineNumber] nvarchar(255) NULL,
+    [LineTypeID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [ProductUOMID] bigint NULL DEFAULT 0,
+    [QtyOrdered] decimal(18,6) NULL DEFAULT 0,
+    [SOHQtyOrdered] decimal(18,6) NULL DEFAULT 0,
+    [QtyShipped] decimal(18,6) NULL DEFAULT 0,
+    [SOHQtyShipped] decimal(18,6) NULL DEFAULT 0,
+    [BackOrderQty] decimal(18,6) NULL DEFAULT 0,
+    [LineCompleted] int NULL DEFAULT 0,
+    [UnitCost] decimal(18,6) NULL DEFAULT 0,
+    [TaxID] bigint NULL DEFAULT 0,
+    [ExciseID] bigint NULL DEFAULT 0,
+    [ExciseUnit] decimal(18,6) NULL DEFAULT 0,
+    [ExciseRate] decimal(18,6) NULL DEFAULT 0,
+    [TaxRate] decimal(18,6) NULL DEFAULT 0,
+    [Tax] decimal(18,6) NULL DEFAULT 0,
+    [LineTotal] decimal(18,6) NULL DEFAULT 0,
+    [LineExtension] decimal(18,6) NULL DEFAULT 0,
+    [LocalLineExtension] decimal(18,6) NULL DEFAULT 0,
+    [Comment] nvarchar(max) NULL,
+    [Tint] nvarchar(255) NULL,
+    [InvoiceLineID] bigint NULL DEFAULT 0,
+    [ConsolidPickingSlipID] bigint NULL DEFAULT 0,
+    [SOHQuantity] decimal(18,6) NULL DEFAULT 0,
+    [DiscPercentage] decimal(18,6) NULL DEFAULT 0,
+    [DiscountAmount] decimal(18,6) NULL DEFAULT 0,
+    [UnitPrice] decimal(18,6) NULL DEFAULT 0,
+    [LocalUnitPrice] decimal(18,6) NULL DEFAULT 0,
+    [DespatchDate] datetime NULL,
+    [ManualPrice] int NULL DEFAULT 0,
+    [CataloguePrice] int NULL DEFAULT 0,
+    [UnitPriceInclTax] decimal(18,6) NULL DEFAULT 0,
+    [ProductDesc] nvarchar(255) NULL,
+    [PromotionPriceID] bigint NULL DEFAULT 0,
+    [KiloPriced] int NULL DEFAULT 0,
+    [TotalWeightEntered] int NULL DEFAULT 0,
+    [PricingEffectiveID] bigint NULL DEFAULT 0,
+    [OnCostFreight] decimal(18,6) NULL DEFAULT 0,
+    [TotalWeight] decimal(18,6) NULL DEFAULT 0,
+    [TotalVolume] decimal(18,6) NULL DEFAULT 0,
+    [ManualCost] int NULL DEFAULT 0,
+    [UnitPriceDiscPerc] decimal(18,6) NULL DEFAULT 0,
+    [SystemPrice] decimal(18,6) NULL DEFAULT 0,
+    [PromoDiscValue] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SalesOrderTemplateSchedule] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SalesOrderTemplateID] bigint NULL DEFAULT 0,
+    [StartDate] datetime NULL,
+    [FrequencyWeeks] int NULL DEFAULT 0,
+    [Active] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SalesOrderTemplateScheduleDays] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SalesOrderTemplateScheduleID] bigint NULL DEFAULT 0,
+    [DayOfWeekEnum] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SalesOrderBatchDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SalesOrderID] bigint NULL DEFAULT 0,
+    [SalesOrderLineID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [SerialBatchID] bigint NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [QtyOrdered] decimal(18,6) NULL DEFAULT 0,
+    [QtyShipped] decimal(18,6) NULL DEFAULT 0,
+    [UseByDate] datetime NULL,
+    [GradeID] bigint NULL DEFAULT 0,
+    [MfgDate] datetime NULL,
+    [ProdWHBatchBinID] bigint NULL DEFAULT 0,
+    [SOHQtyOrdered] decimal(18,6) NULL DEFAULT 0,
+    [SOHQtyShipped] decimal(18,6) NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [QtyPicked] decimal(18,6) NULL DEFAULT 0,
+    [PickedFlag] int NULL DEFAULT 0,
+    [ScannedFlag] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SalesOrderBulkSlipDelivRun] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SalesOrderBulkSlipID] bigint NULL DEFAULT 0,
+    [DeliveryRunID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SalesOrderExtraCharge] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Tax] decimal(18,6) NULL DEFAULT 0,
+    [ChargeTotal] decimal(18,6) NULL DEFAULT 0,
+    [DiscAmount] decimal(18,6) NULL DEFAULT 0,
+    [ChargeID] bigint NULL DEFAULT 0,
+    [ChargeTaxID] bigint NULL DEFAULT 0,
+    [SalesOrderID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SalesOrderExtraCharge_Quote] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Tax] decimal(18,6) NULL DEFAULT 0,
+    [ChargeTotal] decimal(18,6) NULL DEFAULT 0,
+    [DiscAmount] decimal(18,6) NULL DEFAULT 0,
+    [ChargeID] bigint NULL DEFAULT 0,
+    [ChargeTaxID] bigint NULL DEFAULT 0,
+    [SalesOrderID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SalesOrderImportExceptions] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SalesOrderID] bigint NULL DEFAULT 0,
+    [RawDataLine] nvarchar(max) NULL,
+    [ErrorMessage] nvarchar(max) NULL,
+    [FileName] nvarchar(255) NULL,
+    [SalesOrderImportExceptionTypeID] bigint NULL DEFAULT 0,
+    [LogWhen] datetime NULL,
+    [IsExceptionCleared] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SalesOrderLineAudit] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [OrderLineID] bigint NULL DEFAULT 0,
+    [DateChange] datetime NULL,
+    [PreviousPrice] decimal(18,6) NULL DEFAULT 0,
+    [NewPrice] decimal(18,6) NULL DEFAULT 0,
+    [PreviousOrdered] decimal(18,6) NULL DEFAULT 0,
+    [OrderedQty] decimal(18,6) NULL DEFAULT 0,
+    [PrevUOMID] bigint NULL DEFAULT 0,
+    [UOMID] bigint NULL DEFAULT 0,
+    [PrevDiscountPrec] decimal(18,6) NULL DEFAULT 0,
+    [DiscountPerc] decimal(18,6) NULL DEFAULT 0,
+    [UserID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [POSDataBinding] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ReferencePropertyName] nvarchar(255) NULL,
+    [BindingDataSource] nvarchar(255) NULL,
+    [BindingMember] nvarchar(255) NULL,
+    [LastUpdated] datetime NULL,
+    [State] int NULL DEFAULT 0,
+    [FullDescription] nvarchar(255) NULL,
+    [ReferenceTypeID] int NULL DEFAULT 0,
+    [ReferenceID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [POSParkedSalesOrder] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [EmployeeID] int NULL DEFAULT 0,
+    [SalesOrderID] int NULL DEFAULT 0,
+    [ParkedDateTime] datetime NULL,
+    [MachineName] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [POSProduct] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ReferenceTypeID] int NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [Name] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [SQLFilter] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [POSProductGroup] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [POSProductID] bigint NULL DEFAULT 0,
+    [POSGroupID] bigint NULL DEFAULT 0,
+    [Name] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [FMS_CashReceiptsHeader] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AfterpayOrderNo] nvarchar(255) NULL,
+    [AutoCalculateFlag] int NULL DEFAULT 0,
+    [BankAccountID] bigint NULL DEFAULT 0,
+    [BatchReferenceNo] nvarchar(255) NULL,
+    [ChangeGiven] decimal(18,6) NULL DEFAULT 0,
+    [CreatedDate] datetime NULL,
+    [CreditCardExpiryDate] datetime NULL,
+    [CreditCardNameOnCard] nvarchar(255) NULL,
+    [CreditCardNo] nvarchar(255) NULL,
+    [CreditCardTypeID] bigint NULL DEFAULT 0,
+    [CurrencyID] bigint NULL DEFAULT 0,
+    [CustomerID] bigint NULL DEFAULT 0,
+    [DDChequeBank] nvarchar(255) NULL,
+    [DDChequeBSB_Branch] nvarchar(255) NULL,
+    [DDChequeReferenceNo] nvarchar(255) NULL,
+    [DDPayeeName] nvarchar(255) NULL,
+    [ExchangeRate] decimal(18,6) NULL DEFAULT 0,
+    [FolioNo] nvarchar(255) NULL,
+    [GLPeriodID] bigint NULL DEFAULT 0,
+    [IsDistributed] int NULL DEFAULT 0,
+    [IsPercentageDiscount] int NULL DEFAULT 0,
+    [ParentFlag] int NULL DEFAULT 0,
+    [PaymentMethodID] bigint NULL DEFAULT 0,
+    [PaymentReference] nvarchar(255) NULL,
+    [ProFormaInvoiceID] bigint NULL DEFAULT 0,
+    [ReceiptDate] datetime NULL,
+    [ReceiptNo] nvarchar(255) NULL,
+    [ReconciliatedFlag] int NULL DEFAULT 0,
+    [SettlementDiscount] decimal(18,6) NULL DEFAULT 0,
+    [StatusID] bigint NULL DEFAULT 0,
+    [TotalAmount] decimal(18,6) NULL DEFAULT 0,
+    [UnAllocatedAdjustment] decimal(18,6) NULL DEFAULT 0,
+    [UnAllocatedCash] decimal(18,6) NULL DEFAULT 0,
+    [UnAllocatedDiscount] decimal(18,6) NULL DEFAULT 0,
+    [VoucherID] bigint NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [BankDepositID] bigint NULL DEFAULT 0,
+    [GUID] nvarchar(50) NULL
+)
+GO
+
+CREATE TABLE [Employee] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [EmployeeNo] nvarchar(255) NULL,
+    [Name] nvarchar(255) NULL,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0,
+    [Active] int NULL DEFAULT 0,
+    [IsCounterStaff] int NULL DEFAULT 0,
+    [CardNumber] nvarchar(255) NULL,
+    [SalesmanID] bigint NULL DEFAULT 0,
+    [EmployeeTypeID] bigint NULL DEFAULT 0,
+    [AddressID] bigint NULL DEFAULT 0,
+    [PricingDebtorID] bigint NULL DEFAULT 0,
+    [MaxDiscount] decimal(18,6) NULL DEFAULT 0,
+    [DefaultWarehouseID] bigint NULL DEFAULT 0,
+    [DefaultDepotID] bigint NULL DEFAULT 0
+)
+GO
+
+-- Stock movements, regrades, re-orders, stocktakes and record transfers.
+CREATE TABLE [StockMovement] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockMovementNo] nvarchar(255) NULL,
+    [StockMovementDate] datetime NULL,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [FromWarehouseID] bigint NULL DEFAULT 0,
+    [ToWarehouseID] bigint NULL DEFAULT 0,
+    [CreatedDateTime] datetime NULL,
+    [UserID] bigint NULL DEFAULT 0,
+    [StatusID] bigint NULL DEFAULT 0,
+    [Reference] nvarchar(255) NULL,
+    [Notes] nvarchar(max) NULL,
+    [LastUpdated] datetime NULL,
+    [FromWhsAreaID] bigint NULL DEFAULT 0,
+    [FromWorkCentreID] bigint NULL DEFAULT 0,
+    [ToWhsAreaID] bigint NULL DEFAULT 0,
+    [ToWorkCentreID] bigint NULL DEFAULT 0,
+    [AssignedToID] bigint NULL DEFAULT 0,
+    [ReplenishMethodID] bigint NULL DEFAULT 0,
+    [ProdReportGroupID] bigint NULL DEFAULT 0,
+    [StockMovementType] int NULL DEFAULT 0,
+    [KitProductID] bigint NULL DEFAULT 0,
+    [KitBinLocationID] bigint NULL DEFAULT 0,
+    [KitQuantity] decimal(18,6) NULL DEFAULT 0,
+    [ConvertProduct] int NULL DEFAULT 0,
+    [MfgDate] datetime NULL,
+    [SellPrice] decimal(18,6) NULL DEFAULT 0,
+    [ActualMovementDate] datetime NULL,
+    [PriorityOption] int NULL DEFAULT 0,
+    [IsReplenishmentFlag] int NULL DEFAULT 0,
+    [AllowMoveFromPackagesFlag] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StockMovementLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NULL DEFAULT 0,
+    [UOMID] bigint NULL DEFAULT 0,
+    [TransferQty] decimal(18,6) NULL DEFAULT 0,
+    [SOHQuantity] decimal(18,6) NULL DEFAULT 0,
+    [StockMovementID] bigint NULL DEFAULT 0,
+    [ToProductID] bigint NULL DEFAULT 0,
+    [ProductCost] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StockMovementBatchDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockMovementLineID] bigint NULL DEFAULT 0,
+    [StockMovementID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [GradeID] bigint NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [MfgDate] datetime NULL,
+    [UseByDate] datetime NULL,
+    [TransferQty] decimal(18,6) NULL DEFAULT 0,
+    [SOHQuantity] decimal(18,6) NULL DEFAULT 0,
+    [FromProdWHBatchBinID] bigint NULL DEFAULT 0,
+    [ToBinLocationID] bigint NULL DEFAULT 0,
+    [NewGradeID] bigint NULL DEFAULT 0,
+    [RegradeReasonID] bigint NULL DEFAULT 0,
+    [ManualReason] nvarchar(255) NULL,
+    [ToProductID] bigint NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [FromSOHQtyPicked] decimal(18,6) NULL DEFAULT 0,
+    [ToSOHQtyPutAway] decimal(18,6) NULL DEFAULT 0,
+    [SOHQtyReserved] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StockRegradeLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [RegradeID] bigint NULL DEFAULT 0,
+    [LineNumber] int NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [MfgDate] datetime NULL,
+    [UseByDate] datetime NULL,
+    [Serial_Batch] nvarchar(255) NULL,
+    [OldGradeID] bigint NULL DEFAULT 0,
+    [SOHQty] decimal(18,6) NULL DEFAULT 0,
+    [NewGradeID] bigint NULL DEFAULT 0,
+    [SOHRegradeQty] decimal(18,6) NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [StockNotesID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StockReOrderWarehouse] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockReOrderID] bigint NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StockReOrderLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockReOrderID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [ProductUOMID] bigint NULL DEFAULT 0,
+    [OrderQty] decimal(18,6) NULL DEFAULT 0,
+    [SupplierID] bigint NULL DEFAULT 0,
+    [CostPrice] decimal(18,6) NULL DEFAULT 0,
+    [PurchaseUOMID] bigint NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [ManuallyAddedLine] int NULL DEFAULT 0,
+    [StorageUOMID] bigint NULL DEFAULT 0,
+    [SOHQty] decimal(18,6) NULL DEFAULT 0,
+    [InTransitQty] decimal(18,6) NULL DEFAULT 0,
+    [CommittedQty] decimal(18,6) NULL DEFAULT 0,
+    [OnOrderQty] decimal(18,6) NULL DEFAULT 0,
+    [MinStockLevel] decimal(18,6) NULL DEFAULT 0,
+    [MaxStockLevel] decimal(18,6) NULL DEFAULT 0,
+    [CalcReorder] decimal(18,6) NULL DEFAULT 0,
+    [StorageConversion] decimal(18,6) NULL DEFAULT 0,
+    [StorageQty] decimal(18,6) NULL DEFAULT 0,
+    [SourceSOHQty] decimal(18,6) NULL DEFAULT 0,
+    [SourceAvailQty] decimal(18,6) NULL DEFAULT 0,
+    [OrdersOnTheWay] decimal(18,6) NULL DEFAULT 0,
+    [WIPQty] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StockReOrderDocuments] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockReOrderID] bigint NULL DEFAULT 0,
+    [DocumentID] bigint NULL DEFAULT 0,
+    [DocumentTypeID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StocktakeAccessRating] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AccessRatingID] bigint NULL DEFAULT 0,
+    [StocktakeID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StocktakeDepartment] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StocktakeID] int NULL DEFAULT 0,
+    [DepartmentID] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StocktakeProduct] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StocktakeID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StocktakeLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StocktakeID] bigint NULL DEFAULT 0,
+    [WHBatchBinID] bigint NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [GradeID] bigint NULL DEFAULT 0,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [Serial_Batch] nvarchar(255) NULL,
+    [SOHQty] decimal(18,6) NULL DEFAULT 0,
+    [CountQty] decimal(18,6) NULL DEFAULT 0,
+    [PageNo] bigint NULL DEFAULT 0,
+    [LineNo] bigint NULL DEFAULT 0,
+    [LineNotes] nvarchar(max) NULL,
+    [JobID] bigint NULL DEFAULT 0,
+    [BatchCardID] bigint NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [PreCounted] int NULL DEFAULT 0,
+    [WIPQty] decimal(18,6) NULL DEFAULT 0,
+    [ManualReason] nvarchar(255) NULL,
+    [ReasonID] bigint NULL DEFAULT 0,
+    [ProductCost] decimal(18,6) NULL DEFAULT 0,
+    [StockNotesID] nvarchar(255) NULL,
+    [AssignedToID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StocktakeLineCount] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StocktakeID] bigint NULL DEFAULT 0,
+    [StocktakeLineID] bigint NULL DEFAULT 0,
+    [CountQty] decimal(18,6) NULL DEFAULT 0,
+    [EnteredByID] bigint NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [UOMID] bigint NULL DEFAULT 0,
+    [EnteredQty] decimal(18,6) NULL DEFAULT 0,
+    [LocationID] bigint NULL DEFAULT 0,
+    [Reference] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [StocktakeWIPAffected] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StocktakeID] bigint NULL DEFAULT 0,
+    [StocktakeLineID] bigint NULL DEFAULT 0,
+    [BatchCardID] bigint NULL DEFAULT 0,
+    [JobID] bigint NULL DEFAULT 0,
+    [AlterQty] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [RMS_Transfers] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [RecordID] bigint NULL DEFAULT 0,
+    [OldWarehouseID] bigint NULL DEFAULT 0,
+    [NewWarehouseID] bigint NULL DEFAULT 0,
+    [OldLocationID] bigint NULL DEFAULT 0,
+    [NewLocationID] bigint NULL DEFAULT 0,
+    [TransferDate] datetime NULL,
+    [CompletionDate] datetime NULL,
+    [UserID] bigint NULL DEFAULT 0,
+    [Status] int NULL DEFAULT 0,
+    [CurStatusID] bigint NULL DEFAULT 0,
+    [PrevStatusID] bigint NULL DEFAULT 0,
+    [Descendants] int NULL DEFAULT 0,
+    [Details] nvarchar(max) NULL,
+    [ParentTfrID] bigint NULL DEFAULT 0,
+    [EmployeeID] bigint NULL DEFAULT 0
+)
+GO
+
+-- Put-away and picking: put-aways, manufacturing pick jobs, parts used and colours of jobs,
+-- production line groups, master batches; asset products.
+CREATE TABLE [WMS_PutAway] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PutAwayNo] nvarchar(255) NULL,
+    [PutAwayDate] datetime NULL,
+    [StatusID] bigint NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [ProductGroupID] bigint NULL DEFAULT 0,
+    [MfgJobID] bigint NULL DEFAULT 0,
+    [BatchCardID] bigint NULL DEFAULT 0,
+    [StockOrderID] bigint NULL DEFAULT 0,
+    [PurchaseOrderID] bigint NULL DEFAULT 0,
+    [SystemType] int NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0,
+    [DateEntered] datetime NULL,
+    [EnteredByID] bigint NULL DEFAULT 0,
+    [Instructions] nvarchar(max) NULL,
+    [PrintedFlag] int NULL DEFAULT 0,
+    [AssignedToID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_PutAwayLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NULL DEFAULT 0,
+    [UOMID] bigint NULL DEFAULT 0,
+    [StockQty] decimal(18,6) NULL DEFAULT 0,
+    [PickedQty] decimal(18,6) NULL DEFAULT 0,
+    [PutAwayID] bigint NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_PutAwayBatchBin] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PutAwayID] bigint NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [GradeID] bigint NULL DEFAULT 0,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [SerialBatch] nvarchar(255) NULL,
+    [StockQty] decimal(18,6) NULL DEFAULT 0,
+    [PickedQty] decimal(18,6) NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [UOMID] bigint NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [MixName] nvarchar(255) NULL,
+    [IssueNo] int NULL DEFAULT 0,
+    [StockNotesID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MFG_PickJob] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [JobID] bigint NULL DEFAULT 0,
+    [PickDate] datetime NULL,
+    [EnteredByID] bigint NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [StatusID] bigint NULL DEFAULT 0,
+    [PickQty] decimal(18,6) NULL DEFAULT 0,
+    [PickNumber] nvarchar(255) NULL,
+    [Notes] nvarchar(max) NULL,
+    [OutstandingFlag] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MFG_PickJobLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [LineNumber] nvarchar(255) NULL,
+    [PickJobID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [ProductUOMID] bigint NULL DEFAULT 0,
+    [Quantity] decimal(18,6) NULL DEFAULT 0,
+    [SOHQuantity] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MFG_PickJobBatchBin] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PickJobID] bigint NULL DEFAULT 0,
+    [PickJobLineID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [GradeID] bigint NULL DEFAULT 0,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [SerialBatch] nvarchar(255) NULL,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [Quantity] decimal(18,6) NULL DEFAULT 0,
+    [SOHQuantity] decimal(18,6) NULL DEFAULT 0,
+    [ProdWHBatchBinID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MFG_JobPartsUsed] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [JobID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [UOMID] bigint NULL DEFAULT 0,
+    [GradeID] bigint NULL DEFAULT 0,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [PickedQty] decimal(18,6) NULL DEFAULT 0,
+    [UsedQty] decimal(18,6) NULL DEFAULT 0,
+    [WorkCentreID] bigint NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [MFG_JobProductColour] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [JobID] bigint NULL DEFAULT 0,
+    [ProductColourObjectID] bigint NULL DEFAULT 0,
+    [ProductMaterialID] bigint NULL DEFAULT 0,
+    [IsAllMaterials] int NULL DEFAULT 0,
+    [ProductColourID] bigint NULL DEFAULT 0,
+    [AutoSubstituteOnChangeOfColour] int NULL DEFAULT 0,
+    [Active] int NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MFG_ProductionLineGroup] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductGroupID] bigint NULL DEFAULT 0,
+    [ProductionLineID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [VALLATRO_MasterBatch] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BatchNumber] nvarchar(255) NULL,
+    [DoNotSchedule] int NULL DEFAULT 0,
+    [EnteredByID] bigint NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [FMWorkCentreID] bigint NULL DEFAULT 0,
+    [FormulaID] bigint NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [ProcedureID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [Quantity] decimal(18,6) NULL DEFAULT 0,
+    [SalesOrderLineID] bigint NULL DEFAULT 0,
+    [ScheduleDueDate] datetime NULL,
+    [ScheduleStartDate] datetime NULL,
+    [StatusID] bigint NULL DEFAULT 0,
+    [TopMostMasterBatchID] bigint NULL DEFAULT 0,
+    [UOMID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [AMS_Product] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CategoryID] bigint NULL DEFAULT 0,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [Manufacturer] nvarchar(255) NULL,
+    [Brand] nvarchar(255) NULL,
+    [Model] nvarchar(255) NULL,
+    [BookDeprMethodID] bigint NULL DEFAULT 0,
+    [BookDeprRate] decimal(18,6) NULL DEFAULT 0,
+    [BookDeprYears] decimal(18,6) NULL DEFAULT 0,
+    [TaxDeprMethodID] bigint NULL DEFAULT 0,
+    [TaxDeprRate] decimal(18,6) NULL DEFAULT 0,
+    [TaxDeprYears] decimal(18,6) NULL DEFAULT 0,
+    [TaxSameAsBook] int NULL DEFAULT 0,
+    [Active] int NULL DEFAULT 0,
+    [GLAccountID] bigint NULL DEFAULT 0,
+    [SupplierID] bigint NULL DEFAULT 0,
+    [CreatedDate] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [AMS_Product_ML] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AMS_ProductID] bigint NULL DEFAULT 0,
+    [LanguageID] bigint NULL DEFAULT 0,
+    [Code] nvarchar(50) NULL,
+    [Description] nvarchar(255) NULL,
+    [Manufacturer] nvarchar(255) NULL,
+    [Brand] nvarchar(255) NULL,
+    [Model] nvarchar(255) NULL
+)
+GO
+
+-- What the PDAs hand the server (picks, receipts, movements, purchase orders, photos, label
+-- checks); the server queue processes and deletes them.
+CREATE TABLE [ServerCustomerOrderPick] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CustomerOrderID] bigint NULL DEFAULT 0,
+    [DispatchBinID] bigint NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [ServerCustomerOrderPickBatches] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CustomerOrderID] bigint NULL DEFAULT 0,
+    [CustomerOrderLineID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [StockBinLocationID] bigint NULL DEFAULT 0,
+    [GradeID] bigint NULL DEFAULT 0,
+    [NotesID] bigint NULL DEFAULT 0,
+    [StockNotes] nvarchar(max) NULL,
+    [QtyOrdered] decimal(18,6) NULL DEFAULT 0,
+    [QtyPicked] decimal(18,6) NULL DEFAULT 0,
+    [QtyShipped] decimal(18,6) NULL DEFAULT 0,
+    [PickedFlag] int NULL DEFAULT 0,
+    [CreateSerial] int NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [ScannedFlag] int NULL DEFAULT 0,
+    [PickUOMPickedQty] decimal(18,6) NULL DEFAULT 0,
+    [PickUOMShippedQty] decimal(18,6) NULL DEFAULT 0,
+    [PickProdAltUOMID] bigint NULL DEFAULT 0,
+    [LabelPrintCount] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerCustomerOrderPickCharges] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CustomerOrderID] bigint NULL DEFAULT 0,
+    [ChargeID] bigint NULL DEFAULT 0,
+    [ChargeQuantity] decimal(18,6) NULL DEFAULT 0,
+    [ChargeUOMID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerCustomerOrderPickShipment] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CustomerOrderID] bigint NULL DEFAULT 0,
+    [Qty] int NULL DEFAULT 0,
+    [PackageTypeID] bigint NULL DEFAULT 0,
+    [Weight] decimal(18,6) NULL DEFAULT 0,
+    [Length] decimal(18,6) NULL DEFAULT 0,
+    [Width] decimal(18,6) NULL DEFAULT 0,
+    [Height] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerCustomerOrderPickTraceOut] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CustomerOrderID] bigint NULL DEFAULT 0,
+    [CustomerOrderLineID] bigint NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [GradeID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [AuthorisedUserID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerCustomerOrderBulkPick] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BulkPickSlipID] bigint NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [DispatchBinID] bigint NULL DEFAULT 0,
+    [ShortPickFlag] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerCustomerOrderBulkPickBatches] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BulkPickSlipID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [ProductUOMID] bigint NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [GradeID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [StockBinLocationID] bigint NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [QtyPicked] decimal(18,6) NULL DEFAULT 0,
+    [QtyShipped] decimal(18,6) NULL DEFAULT 0,
+    [PickedFlag] int NULL DEFAULT 0,
+    [CrossDockFlag] int NULL DEFAULT 0,
+    [CNItemLineID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerSalesOrderBulkPick] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BulkPickSlipID] bigint NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [DispatchBinID] bigint NULL DEFAULT 0,
+    [ShortPickFlag] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerSalesOrderBulkPickBatches] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BoxNumber] int NULL DEFAULT 0,
+    [BulkPickSlipID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [GradeID] bigint NULL DEFAULT 0,
+    [QtyShipped] decimal(18,6) NULL DEFAULT 0,
+    [QtyPicked] decimal(18,6) NULL DEFAULT 0,
+    [PickedFlag] int NULL DEFAULT 0,
+    [ProductUOMID] bigint NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerStockMovementPick] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockMovementID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerStockMovementPickBatches] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockMovementID] bigint NULL DEFAULT 0,
+    [StockMovementLineID] bigint NULL DEFAULT 0,
+    [FromProdWHBatchBinID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [GradeID] bigint NULL DEFAULT 0,
+    [NewGradeID] bigint NULL DEFAULT 0,
+    [SOHQuantity] decimal(18,6) NULL DEFAULT 0,
+    [ToBinLocationID] bigint NULL DEFAULT 0,
+    [TransferQty] decimal(18,6) NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [FromSOHQtyPicked] decimal(18,6) NULL DEFAULT 0,
+    [ToSOHQtyPutAway] decimal(18,6) NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerStockOrderReceipt] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockOrderID] bigint NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [IsNew] int NULL DEFAULT 0,
+    [Reference] nvarchar(255) NULL,
+    [CustomerReference] nvarchar(255) NULL,
+    [Instructions] nvarchar(max) NULL,
+    [DeliveryDocketNo] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [ServerStockOrderReceiptBatches] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockOrderID] bigint NULL DEFAULT 0,
+    [StockOrderLineID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [QtyOrdered] decimal(18,6) NULL DEFAULT 0,
+    [QtyReceived] decimal(18,6) NULL DEFAULT 0,
+    [UOMID] bigint NULL DEFAULT 0,
+    [GradeID] bigint NULL DEFAULT 0,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [ScannedFlag] int NULL DEFAULT 0,
+    [PDAStockOrderBatchDetailID] bigint NULL DEFAULT 0,
+    [StockNotesID] bigint NULL DEFAULT 0,
+    [StockNotes] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [ServerStockOrderReceiptCharges] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockOrderID] bigint NULL DEFAULT 0,
+    [ChargeID] bigint NULL DEFAULT 0,
+    [ChargeQuantity] decimal(18,6) NULL DEFAULT 0,
+    [ChargeUOMID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerStockOrderReceiptPackages] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockOrderID] bigint NULL DEFAULT 0,
+    [PackageNumberID] bigint NULL DEFAULT 0,
+    [Barcode] nvarchar(255) NULL,
+    [PalletNo] nvarchar(255) NULL,
+    [PackageTypeID] bigint NULL DEFAULT 0,
+    [BinLocationID] bigint NULL DEFAULT 0,
+    [Slipsheet] int NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerStockOrderAnswer] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StockOrderID] bigint NULL DEFAULT 0,
+    [StockOrderLineID] bigint NULL DEFAULT 0,
+    [StockOrderBatchDetailID] bigint NULL DEFAULT 0,
+    [QuestionID] bigint NULL DEFAULT 0,
+    [DisplayOrder] int NULL DEFAULT 0,
+    [AnswerTime] datetime NULL,
+    [AnswerType] int NULL DEFAULT 0,
+    [TextAnswer] nvarchar(max) NULL,
+    [NumericAnswer] decimal(18,6) NULL DEFAULT 0,
+    [IncorrectAnswer] bit NULL DEFAULT 0,
+    [PackageID] bigint NULL DEFAULT 0,
+    [StockNotesID] bigint NULL DEFAULT 0,
+    [EnteredByID] bigint NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerStockOrderPhoto] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PDAUID] nvarchar(255) NULL,
+    [StockOrderID] bigint NULL DEFAULT 0,
+    [StockOrderLineID] bigint NULL DEFAULT 0,
+    [PhotoData] varbinary(max) NULL,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NULL DEFAULT 0,
+    [StockOrderAnswerID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerPurchaseOrder] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PurchaseOrderID] bigint NULL DEFAULT 0,
+    [OrderNo] nvarchar(255) NULL,
+    [BackOrderNo] nvarchar(255) NULL,
+    [OrderDate] datetime NULL,
+    [DateWanted] datetime NULL,
+    [AllowBackOrderFlag] int NULL DEFAULT 0,
+    [PrincipalID] bigint NULL DEFAULT 0,
+    [WarehouseID] bigint NULL DEFAULT 0,
+    [SupplierID] bigint NULL DEFAULT 0,
+    [Reference] nvarchar(255) NULL,
+    [DeliveryDocketNo] nvarchar(255) NULL,
+    [StatusID] bigint NULL DEFAULT 0,
+    [ReceiptDate] datetime NULL,
+    [UserID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerPurchaseOrderBinLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PurchaseOrderID] bigint NULL DEFAULT 0,
+    [PurchaseOrderLineID] bigint NULL DEFAULT 0,
+    [ProductID] bigint NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [QtyReceived] decimal(18,6) NULL DEFAULT 0,
+    [UOMID] bigint NULL DEFAULT 0,
+    [GradeID] bigint NULL DEFAULT 0,
+    [UseByDate] datetime NULL,
+    [MfgDate] datetime NULL,
+    [BinLocationID] bigint NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ServerLabelVerification] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ManifestID] bigint NULL DEFAULT 0,
+    [BulkSlipID] bigint NULL DEFAULT 0,
+    [ShortLabelVerifyFlag] int NULL DEFAULT 0
+)
+GO
 
 -- Finance: invoices, journals, GL
 -- The company's own details, one row (clsCompanyInfo); OperCurrencyID is the operating currency
@@ -4581,6 +8511,642 @@ INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmInvoiceUpdate_Perio
 GO
 
 
+-- Finance (the rest): invoice lines, sublines, distributions and runs, service credit lines;
+-- creditors' GL accounts, communications, journals, payments, cheques, initial loads, invoice
+-- containers and exports; debtor journals and web users; bank deposits and reconciliation; prompt
+-- payments; GL budgets and mappings; BAS, withholding and Thai tax; assets; fleets; the debug log.
+-- Types as the entity classes hold them (cls_<Table>), else as the code's SQL writes and reads them.
+CREATE TABLE [AMS_Depreciation] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AssetID] bigint NOT NULL DEFAULT 0,
+    [TranDate] datetime NULL,
+    [DeprDate] datetime NULL,
+    [GLYearID] bigint NOT NULL DEFAULT 0,
+    [GLPeriodID] bigint NOT NULL DEFAULT 0,
+    [BookDepr] float NOT NULL DEFAULT 0,
+    [BookOverride] int NOT NULL DEFAULT 0,
+    [TaxDepr] float NOT NULL DEFAULT 0,
+    [TaxOverride] int NOT NULL DEFAULT 0,
+    [IsDistributed] int NOT NULL DEFAULT 0,
+    [UserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [AMS_Transaction] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AssetID] bigint NOT NULL DEFAULT 0,
+    [TranDate] datetime NULL,
+    [TypeID] bigint NOT NULL DEFAULT 0,
+    [ParentID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [LocationID] bigint NOT NULL DEFAULT 0,
+    [DepartmentID] bigint NOT NULL DEFAULT 0,
+    [GLLocationID] bigint NOT NULL DEFAULT 0,
+    [GLAccountID] bigint NOT NULL DEFAULT 0,
+    [PurchaseDate] datetime NULL,
+    [PurchaseCost] float NOT NULL DEFAULT 0,
+    [ResidualValue] float NOT NULL DEFAULT 0,
+    [BookDeprMethodID] bigint NOT NULL DEFAULT 0,
+    [BookDeprRate] float NOT NULL DEFAULT 0,
+    [BookDeprStartDate] datetime NULL,
+    [BookDeprEndDate] datetime NULL,
+    [BookDeprInitial] float NOT NULL DEFAULT 0,
+    [TaxDeprMethodID] bigint NOT NULL DEFAULT 0,
+    [TaxDeprRate] float NOT NULL DEFAULT 0,
+    [TaxDeprStartDate] datetime NULL,
+    [TaxDeprEndDate] datetime NULL,
+    [TaxDeprInitial] float NOT NULL DEFAULT 0,
+    [UserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [CreditorCommsDetails] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CreditorID] bigint NOT NULL DEFAULT 0,
+    [ExportMailingTypeID] bigint NOT NULL DEFAULT 0,
+    [DeliveryMethodID] bigint NOT NULL DEFAULT 0,
+    [EmailTypeID] bigint NOT NULL DEFAULT 0,
+    [AttachFileFormatTypeID] bigint NOT NULL DEFAULT 0,
+    [TelephoneTypeID] bigint NOT NULL DEFAULT 0,
+    [FaxTypeID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [CreditorGLAccount] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CreditorID] bigint NOT NULL DEFAULT 0,
+    [GLAccountID] bigint NOT NULL DEFAULT 0,
+    [GLLocationID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [DebugLog] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [LogWhen] datetime NULL,
+    [Version] nvarchar(255) NULL,
+    [FilePath] nvarchar(255) NULL,
+    [LineNumber] int NOT NULL DEFAULT 0,
+    [MemberName] nvarchar(255) NULL,
+    [CallStack] nvarchar(max) NULL,
+    [DebugMessage] nvarchar(max) NULL,
+    [MachineName] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [FleetLink] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [FMS_BankDeposit] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DepositNo] nvarchar(255) NULL,
+    [DepositDate] datetime NULL,
+    [BankAccountID] bigint NOT NULL DEFAULT 0,
+    [UserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_BankReconciliation] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [FolioNo] nvarchar(255) NULL,
+    [ReconciliationNo] nvarchar(255) NULL,
+    [StatementNo] nvarchar(255) NULL,
+    [StatementDate] datetime NULL,
+    [OpeningBalance] float NOT NULL DEFAULT 0,
+    [ClosingBalance] float NOT NULL DEFAULT 0,
+    [BankAccountID] bigint NOT NULL DEFAULT 0,
+    [CreatedDate] datetime NULL,
+    [CreatedByUserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUpdatedByUserID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [OpeningDate] datetime NULL,
+    [BankDeposits] float NOT NULL DEFAULT 0,
+    [BankWithdrawals] float NOT NULL DEFAULT 0,
+    [GLAccountID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_BankReconciliation_Detail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BankReconciliationID] bigint NOT NULL DEFAULT 0,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [ReferenceTypeID] bigint NOT NULL DEFAULT 0,
+    [StatementDate] datetime NULL
+)
+GO
+
+CREATE TABLE [FMS_BAS_ManualEntry] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BASPeriodID] bigint NOT NULL DEFAULT 0,
+    [BASCategoryID] bigint NOT NULL DEFAULT 0,
+    [DocTypeID] bigint NOT NULL DEFAULT 0,
+    [DocNo] nvarchar(255) NULL,
+    [DocDate] datetime NULL,
+    [RefCode] nvarchar(255) NULL,
+    [RefName] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [NetAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [GSTAmount] float NOT NULL DEFAULT 0,
+    [GSTFreeAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [GrossAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [CreatedByUserID] bigint NOT NULL DEFAULT 0,
+    [CreatedDate] datetime NULL,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [FMS_CashReceiptsLines] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CashReceiptsHeaderID] bigint NOT NULL DEFAULT 0,
+    [DocRefTypeID] bigint NOT NULL DEFAULT 0,
+    [DocRefID] bigint NOT NULL DEFAULT 0,
+    [AmountPaid] decimal(18,6) NOT NULL DEFAULT 0,
+    [DiscountAllowed] decimal(18,6) NOT NULL DEFAULT 0,
+    [Adjustments] decimal(18,6) NOT NULL DEFAULT 0,
+    [WithholdingTaxAmount] float NOT NULL DEFAULT 0,
+    [GUID] nvarchar(50) NULL
+)
+GO
+
+CREATE TABLE [FMS_ChequeRegister] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ChequeNo] nvarchar(255) NULL,
+    [BankAccountID] bigint NOT NULL DEFAULT 0,
+    [CreditorID] bigint NOT NULL DEFAULT 0,
+    [ChequeDate] datetime NULL,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [Amount] decimal(18,6) NOT NULL DEFAULT 0,
+    [StatusChangedBy] bigint NOT NULL DEFAULT 0,
+    [WrittenBy] bigint NOT NULL DEFAULT 0,
+    [WrittenTxnDate] datetime NULL,
+    [CreatedDate] datetime NULL,
+    [CreatedBy] bigint NOT NULL DEFAULT 0,
+    [ChequeRunID] bigint NOT NULL DEFAULT 0,
+    [ChequeTypeID] bigint NOT NULL DEFAULT 0,
+    [PromptPaymentID] bigint NOT NULL DEFAULT 0,
+    [RemittanceNotPrint] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_CreditorInitialLoad] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Reference] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [FMS_CreditorInvoiceContainer] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CreditorInvoiceID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [ContainerNo] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [FMS_CreditorInvoiceExportHeader] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Export_Number] nvarchar(255) NULL,
+    [Invoice_Type] int NOT NULL DEFAULT 0,
+    [Export_TypeID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_CreditorInvoiceExportLines] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [HeaderID] bigint NOT NULL DEFAULT 0,
+    [CreditorInvID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_CreditorJournal] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [JournalNo] nvarchar(255) NULL,
+    [InvoiceID] bigint NOT NULL DEFAULT 0,
+    [ReasonID] bigint NOT NULL DEFAULT 0,
+    [JournalUpdated] int NOT NULL DEFAULT 0,
+    [IsDistributed] int NOT NULL DEFAULT 0,
+    [CreditorID] bigint NOT NULL DEFAULT 0,
+    [Amount] float NOT NULL DEFAULT 0,
+    [JournalDate] datetime NULL,
+    [DueDate] datetime NULL,
+    [GLPeriodID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [CurrencyID] bigint NOT NULL DEFAULT 0,
+    [ExchangeRate] float NOT NULL DEFAULT 0,
+    [Reference] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [FMS_CreditorJournalDist] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CreditorJournalID] bigint NOT NULL DEFAULT 0,
+    [GL_AccountID] bigint NOT NULL DEFAULT 0,
+    [GL_LocationID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NULL,
+    [Amount] float NOT NULL DEFAULT 0,
+    [ForeignAmount] float NOT NULL DEFAULT 0,
+    [CurrencyID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_CreditorMonthlyMovement] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CreditorID] bigint NOT NULL DEFAULT 0,
+    [GLPeriodID] bigint NOT NULL DEFAULT 0,
+    [MTDInvoices] decimal(18,6) NOT NULL DEFAULT 0,
+    [MTDCredits] decimal(18,6) NOT NULL DEFAULT 0,
+    [MTDPayments] decimal(18,6) NOT NULL DEFAULT 0,
+    [MTDJournals] decimal(18,6) NOT NULL DEFAULT 0,
+    [CurrencyID] bigint NOT NULL DEFAULT 0,
+    [MTDAdjustments] decimal(18,6) NOT NULL DEFAULT 0,
+    [MTDWithholdingTax] decimal(18,6) NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_CreditorPayment_Bulk] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [FolioNo] nvarchar(255) NULL,
+    [PaymentNo] nvarchar(255) NULL,
+    [PaymentDate] datetime NULL,
+    [PaymentsDueUptoDate] datetime NULL,
+    [CreditorGroupID] bigint NOT NULL DEFAULT 0,
+    [CreditorID] bigint NOT NULL DEFAULT 0,
+    [PaymentReference] nvarchar(255) NULL,
+    [TotalAmount] float NOT NULL DEFAULT 0,
+    [DirectDebit_EFT_AccountID] bigint NOT NULL DEFAULT 0,
+    [DirectDebit_Manual_AccountID] bigint NOT NULL DEFAULT 0,
+    [Cheque_Auto_AccountID] bigint NOT NULL DEFAULT 0,
+    [Cheque_Manual_AccountID] bigint NOT NULL DEFAULT 0,
+    [CreditCard_AccountID] bigint NOT NULL DEFAULT 0,
+    [Cash_AccountID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [CreatedBy] bigint NOT NULL DEFAULT 0,
+    [LastUpdatedBy] bigint NOT NULL DEFAULT 0,
+    [ApprovedBy] bigint NOT NULL DEFAULT 0,
+    [CreatedDate] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [ApprovedDate] datetime NULL,
+    [InvoiceDate] datetime NULL
+)
+GO
+
+CREATE TABLE [FMS_CreditorPaymentsHeader] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CreditorID] bigint NOT NULL DEFAULT 0,
+    [PaymentDate] datetime NULL,
+    [PaymentNo] nvarchar(255) NULL,
+    [PaymentReference] nvarchar(255) NULL,
+    [TotalAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [PaymentMethodID] bigint NOT NULL DEFAULT 0,
+    [BulkPaymentID] bigint NOT NULL DEFAULT 0,
+    [ChequeID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_CreditorPaymentsLines] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PaymentReference] nvarchar(255) NULL,
+    [AmountPaid] decimal(18,6) NOT NULL DEFAULT 0,
+    [CreditorPaymentsHeaderID] bigint NOT NULL DEFAULT 0,
+    [DocRefTypeID] bigint NOT NULL DEFAULT 0,
+    [DocRefID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_CreditorYearlyMovement] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CreditorID] bigint NOT NULL DEFAULT 0,
+    [GLYearID] bigint NOT NULL DEFAULT 0,
+    [YTDInvoices] decimal(18,6) NOT NULL DEFAULT 0,
+    [YTDCredits] decimal(18,6) NOT NULL DEFAULT 0,
+    [YTDReceipts] decimal(18,6) NOT NULL DEFAULT 0,
+    [YTDJournals] decimal(18,6) NOT NULL DEFAULT 0,
+    [YTDWithholdingTax] decimal(18,6) NOT NULL DEFAULT 0,
+    [YTDAdjustments] decimal(18,6) NOT NULL DEFAULT 0,
+    [CurrentBalance] decimal(18,6) NOT NULL DEFAULT 0,
+    [CurrencyID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_DebtorJournal] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [JournalNo] nvarchar(255) NULL,
+    [InvoiceID] bigint NOT NULL DEFAULT 0,
+    [ReasonID] bigint NOT NULL DEFAULT 0,
+    [JournalUpdated] bigint NOT NULL DEFAULT 0,
+    [IsDistributed] int NOT NULL DEFAULT 0,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [Amount] float NOT NULL DEFAULT 0,
+    [JournalDate] datetime NULL,
+    [DueDate] datetime NULL,
+    [GLPeriodID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [CurrencyID] bigint NOT NULL DEFAULT 0,
+    [ExchangeRate] float NOT NULL DEFAULT 0,
+    [Reference] nvarchar(255) NULL,
+    [GUID] nvarchar(50) NULL
+)
+GO
+
+CREATE TABLE [FMS_DebtorJournalDist] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DebtorJournalID] bigint NOT NULL DEFAULT 0,
+    [GL_AccountID] bigint NOT NULL DEFAULT 0,
+    [GL_LocationID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NULL,
+    [Amount] float NOT NULL DEFAULT 0,
+    [ForeignAmount] float NOT NULL DEFAULT 0,
+    [CurrencyID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_GL_Budget] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [GLYearID] bigint NOT NULL DEFAULT 0,
+    [GLAccountID] bigint NOT NULL DEFAULT 0,
+    [GLLocationID] bigint NOT NULL DEFAULT 0,
+    [BudgetAmount] decimal(18,6) NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_GL_MappingHeader] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [GLMappingTypeID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_GL_MappingLines] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Extrend_GL_Acct] nvarchar(255) NULL,
+    [Extrend_GL_Loc] nvarchar(255) NULL,
+    [GL_LocationID] bigint NOT NULL DEFAULT 0,
+    [GL_AccountID] bigint NOT NULL DEFAULT 0,
+    [GL_MappingHeaderID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_InvoiceDistribution] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [InvoiceHeaderID] bigint NOT NULL DEFAULT 0,
+    [GL_LocationID] bigint NOT NULL DEFAULT 0,
+    [GL_AccountID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NULL,
+    [Amount] float NOT NULL DEFAULT 0,
+    [ForeignAmount] float NOT NULL DEFAULT 0,
+    [CurrencyID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_InvoiceLines] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [InvoiceHeaderID] bigint NOT NULL DEFAULT 0,
+    [Amount] float NOT NULL DEFAULT 0,
+    [DateField1] datetime NULL,
+    [DateField2] datetime NULL,
+    [FlagField1] int NOT NULL DEFAULT 0,
+    [FlagField2] int NOT NULL DEFAULT 0,
+    [FlagField3] int NOT NULL DEFAULT 0,
+    [LineID] bigint NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [NumField1] bigint NOT NULL DEFAULT 0,
+    [NumField10] float NOT NULL DEFAULT 0,
+    [NumField2] float NOT NULL DEFAULT 0,
+    [NumField3] float NOT NULL DEFAULT 0,
+    [NumField4] float NOT NULL DEFAULT 0,
+    [NumField5] float NOT NULL DEFAULT 0,
+    [NumField6] float NOT NULL DEFAULT 0,
+    [NumField7] float NOT NULL DEFAULT 0,
+    [NumField8] float NOT NULL DEFAULT 0,
+    [NumField9] float NOT NULL DEFAULT 0,
+    [Qty] float NOT NULL DEFAULT 0,
+    [TextField1] nvarchar(255) NULL,
+    [TextField10] nvarchar(255) NULL,
+    [TextField11] nvarchar(255) NULL,
+    [TextField12] nvarchar(255) NULL,
+    [TextField13] nvarchar(255) NULL,
+    [TextField14] nvarchar(255) NULL,
+    [TextField15] nvarchar(255) NULL,
+    [TextField2] nvarchar(255) NULL,
+    [TextField3] nvarchar(255) NULL,
+    [TextField4] nvarchar(255) NULL,
+    [TextField5] nvarchar(255) NULL,
+    [TextField6] nvarchar(255) NULL,
+    [TextField7] nvarchar(255) NULL,
+    [TextField8] nvarchar(255) NULL,
+    [TextField9] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [FMS_InvoiceRun] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [RunNo] nvarchar(255) NULL,
+    [RunTypeID] bigint NOT NULL DEFAULT 0,
+    [RunDate] datetime NULL,
+    [FromDate] datetime NULL,
+    [UpToDate] datetime NULL,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [Invoiced] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_InvoiceSublines] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [InvoiceLineID] bigint NOT NULL DEFAULT 0,
+    [LineID] bigint NOT NULL DEFAULT 0,
+    [TextField1] nvarchar(255) NULL,
+    [TextField2] nvarchar(255) NULL,
+    [TextField3] nvarchar(255) NULL,
+    [TextField4] nvarchar(255) NULL,
+    [TextField5] nvarchar(255) NULL,
+    [NumField1] float NOT NULL DEFAULT 0,
+    [NumField2] float NOT NULL DEFAULT 0,
+    [NumField3] float NOT NULL DEFAULT 0,
+    [NumField4] float NOT NULL DEFAULT 0,
+    [NumField5] float NOT NULL DEFAULT 0,
+    [NumField6] float NOT NULL DEFAULT 0,
+    [NumField7] float NOT NULL DEFAULT 0,
+    [DocumentLineID] bigint NOT NULL DEFAULT 0,
+    [NumField10] float NOT NULL DEFAULT 0,
+    [NumField8] float NOT NULL DEFAULT 0,
+    [NumField9] float NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_PromptPayment] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AddressID] bigint NOT NULL DEFAULT 0,
+    [Amount] float NOT NULL DEFAULT 0,
+    [BankAccountID] bigint NOT NULL DEFAULT 0,
+    [ChequeID] bigint NOT NULL DEFAULT 0,
+    [CompBranch] nvarchar(255) NULL,
+    [GLPeriodID] bigint NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [PayeeName] nvarchar(255) NULL,
+    [PaymentDate] datetime NULL,
+    [PaymentMethodID] bigint NOT NULL DEFAULT 0,
+    [PaymentNo] nvarchar(255) NULL,
+    [PaymentRef] nvarchar(255) NULL,
+    [TaxID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_PromptPaymentDist] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PromptPaymentID] bigint NOT NULL DEFAULT 0,
+    [GL_LocationID] bigint NOT NULL DEFAULT 0,
+    [GL_AccountID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NULL,
+    [Amount] float NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_PromptPaymentLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Reference] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [Amount] float NOT NULL DEFAULT 0,
+    [PromptPaymentID] bigint NOT NULL DEFAULT 0,
+    [InvoiceDate] datetime NULL,
+    [GSTAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [BASCategoryID] bigint NOT NULL DEFAULT 0,
+    [CategoryID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_ReconciliationExtra] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BankAccountID] bigint NOT NULL DEFAULT 0,
+    [TypeID] bigint NOT NULL DEFAULT 0,
+    [TranDate] datetime NULL,
+    [ReconciliatedFlag] int NOT NULL DEFAULT 0,
+    [GLAccountID] bigint NOT NULL DEFAULT 0,
+    [GLLocationID] bigint NOT NULL DEFAULT 0,
+    [Amount] float NOT NULL DEFAULT 0,
+    [TaxAmount] float NOT NULL DEFAULT 0,
+    [TaxRate] float NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NULL,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [GLPeriodID] bigint NOT NULL DEFAULT 0,
+    [DocNumber] nvarchar(255) NULL,
+    [RefCode] nvarchar(255) NULL,
+    [RefName] nvarchar(255) NULL,
+    [ABN] nvarchar(255) NULL,
+    [CompBranch] nvarchar(255) NULL,
+    [BAS_CategoryID] bigint NOT NULL DEFAULT 0,
+    [BasGSTFreeAmount] float NOT NULL DEFAULT 0,
+    [BankReconciliationID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_ReplacementDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [InvoiceID] bigint NOT NULL DEFAULT 0,
+    [OrigInvoiceID] bigint NOT NULL DEFAULT 0,
+    [OrigUpdated] int NOT NULL DEFAULT 0,
+    [ReasonID] bigint NOT NULL DEFAULT 0,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [ReplacementDate] datetime NULL
+)
+GO
+
+CREATE TABLE [FMS_WithholdingTax] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [RefType] int NOT NULL DEFAULT 0,
+    [RefID] bigint NOT NULL DEFAULT 0,
+    [TaxID] bigint NOT NULL DEFAULT 0,
+    [TaxRate] float NOT NULL DEFAULT 0,
+    [WTAmount] float NOT NULL DEFAULT 0,
+    [PaymentAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [InvoiceID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_WithholdingTaxForm] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CompBranch] nvarchar(255) NULL,
+    [PNDTypeID] bigint NOT NULL DEFAULT 0,
+    [TaxID] bigint NOT NULL DEFAULT 0,
+    [WTFormNumber] nvarchar(255) NULL,
+    [RefType] int NOT NULL DEFAULT 0,
+    [RefID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ThaiTax_Detail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [GLPeriodID] bigint NOT NULL DEFAULT 0,
+    [TaxCategory] int NOT NULL DEFAULT 0,
+    [TaxCodeID] bigint NOT NULL DEFAULT 0,
+    [GrossAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [NetAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [TaxAmount] float NOT NULL DEFAULT 0,
+    [Percentage] float NOT NULL DEFAULT 0,
+    [DocTypeID] bigint NOT NULL DEFAULT 0,
+    [DocID] bigint NOT NULL DEFAULT 0,
+    [DocDate] datetime NULL,
+    [RefID] bigint NOT NULL DEFAULT 0,
+    [RefCode] nvarchar(255) NULL,
+    [RefName] nvarchar(255) NULL,
+    [TaxIDCode] nvarchar(255) NULL,
+    [CompBranch] nvarchar(255) NULL,
+    [TxnDate] datetime NULL,
+    [Claimable] int NOT NULL DEFAULT 0,
+    [Individual] int NOT NULL DEFAULT 0,
+    [Overseas] int NOT NULL DEFAULT 0,
+    [PNDType] int NOT NULL DEFAULT 0,
+    [Status] int NOT NULL DEFAULT 0,
+    [ReplDetailID] bigint NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [ThaiTax_ManualEntry] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ManualTaxNo] nvarchar(255) NULL,
+    [GLPeriodID] bigint NOT NULL DEFAULT 0,
+    [TaxCategory] int NOT NULL DEFAULT 0,
+    [TaxCodeID] bigint NOT NULL DEFAULT 0,
+    [GrossAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [NetAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [TaxAmount] float NOT NULL DEFAULT 0,
+    [Percentage] float NOT NULL DEFAULT 0,
+    [TaxFreeAmount] float NOT NULL DEFAULT 0,
+    [TaxFreeCodeID] bigint NOT NULL DEFAULT 0,
+    [DocTypeID] bigint NOT NULL DEFAULT 0,
+    [DocNo] nvarchar(255) NULL,
+    [DocDate] datetime NULL,
+    [RefCode] nvarchar(255) NULL,
+    [RefName] nvarchar(255) NULL,
+    [TaxIDCode] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [WebUserDebtor] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [WebUserID] bigint NOT NULL DEFAULT 0,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [IsDefault] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_ServiceCreditLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [LineTotal] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargeTypeID] bigint NOT NULL DEFAULT 0,
+    [ServiceCreditID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+
 -- Manufacturing: BOM, jobs, batch cards
 
 CREATE TABLE [MFG_BOM] (
@@ -4766,7 +9332,2457 @@ INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BATCH
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BATCH_CARD_STATUS', 'SCHEDULE', 'Schedule', 12)
 GO
 
+-- Manufacturing (the rest): job operations, completions, time cards and external movements;
+-- routings and standard comments; chassis and floor plans; QA properties and questions; formula
+-- containers, costs and history; batch plans and batch card staff; employees' other languages;
+-- the exceptions of job status imports.
+CREATE TABLE [Employee_ML] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [EmployeeID] bigint NOT NULL DEFAULT 0,
+    [LanguageID] bigint NOT NULL DEFAULT 0,
+    [EmployeeNo] nvarchar(255) NULL,
+    [Name] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [ManifestLineImportExceptions] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ManifestLineID] bigint NOT NULL DEFAULT 0,
+    [RawDataLine] nvarchar(max) NULL,
+    [ErrorMessage] nvarchar(max) NULL,
+    [FileName] nvarchar(255) NULL,
+    [LogWhen] datetime NULL,
+    [ManifestLineImportExceptionTypeID] bigint NOT NULL DEFAULT 0,
+    [IsExceptionCleared] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MFG_Chassis] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [JobID] bigint NOT NULL DEFAULT 0,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [Notes] nvarchar(max) NULL,
+    [SalesOrderLineID] bigint NOT NULL DEFAULT 0,
+    [PlyColourID] bigint NOT NULL DEFAULT 0,
+    [CushionColourID] bigint NOT NULL DEFAULT 0,
+    [Awning] int NOT NULL DEFAULT 0,
+    [ChassisTypeID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [CreatedBy] bigint NOT NULL DEFAULT 0,
+    [CreatedDate] datetime NULL,
+    [LastUpdatedBy] bigint NOT NULL DEFAULT 0,
+    [LastUpdatedDate] datetime NULL
+)
+GO
+
+CREATE TABLE [MFG_FloorPlan] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [SecondDescription] nvarchar(255) NULL,
+    [Notes] nvarchar(max) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [CreatedBy] bigint NOT NULL DEFAULT 0,
+    [CreatedDate] datetime NULL,
+    [LastUpdatedBy] bigint NOT NULL DEFAULT 0,
+    [LastUpdatedDate] datetime NULL
+)
+GO
+
+CREATE TABLE [MFG_JobCompleteLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CompleteDate] datetime NULL,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [Quantity] float NOT NULL DEFAULT 0,
+    [SerialBatch] nvarchar(255) NULL,
+    [UseByDate] datetime NULL,
+    [BinLocationID] bigint NOT NULL DEFAULT 0,
+    [Comment] nvarchar(max) NULL,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [EmployeeID] bigint NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [JobID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MFG_JobExtMovement] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [JobID] bigint NOT NULL DEFAULT 0,
+    [OperationID] bigint NOT NULL DEFAULT 0,
+    [ReadyQty] float NOT NULL DEFAULT 0,
+    [OffsiteQty] float NOT NULL DEFAULT 0,
+    [ProcessedQty] float NOT NULL DEFAULT 0,
+    [SurplusQty] float NOT NULL DEFAULT 0,
+    [DateRequired] datetime NULL
+)
+GO
+
+CREATE TABLE [MFG_JobOperation] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [OperationNo] int NOT NULL DEFAULT 0,
+    [WorkCentreID] bigint NOT NULL DEFAULT 0,
+    [OperationDesc] nvarchar(255) NULL,
+    [SetupHours] float NOT NULL DEFAULT 0,
+    [FabricationHours] float NOT NULL DEFAULT 0,
+    [ActualSetupHours] float NOT NULL DEFAULT 0,
+    [ActualFabHours] float NOT NULL DEFAULT 0,
+    [JobID] bigint NOT NULL DEFAULT 0,
+    [BOMNodeID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [Quantity] float NOT NULL DEFAULT 0,
+    [ProductDesc] nvarchar(255) NULL,
+    [RoutingOpID] bigint NOT NULL DEFAULT 0,
+    [ProcessUnitCost] float NOT NULL DEFAULT 0,
+    [ProcessTotalCost] float NOT NULL DEFAULT 0,
+    [StartDate] datetime NULL,
+    [EndDate] datetime NULL,
+    [ActualHours] decimal(18,6) NOT NULL DEFAULT 0,
+    [OperationStatusID] bigint NOT NULL DEFAULT 0,
+    [BlockText] nvarchar(max) NULL,
+    [OriginalProductID] bigint NOT NULL DEFAULT 0,
+    [WastagePercentApplied] decimal(18,6) NOT NULL DEFAULT 0,
+    [MoveTo] nvarchar(255) NULL,
+    [DrawingReference] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [MFG_RoutingDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BOMID] bigint NOT NULL DEFAULT 0,
+    [IssueNo] int NOT NULL DEFAULT 0,
+    [DefaultEntry] int NOT NULL DEFAULT 0,
+    [BatchSize] decimal(18,6) NOT NULL DEFAULT 0,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [FGWarehouseID] bigint NOT NULL DEFAULT 0,
+    [BudgetHours] decimal(18,6) NOT NULL DEFAULT 0,
+    [BudgetAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [DebitMaterial] int NOT NULL DEFAULT 0,
+    [CreditFinishedGoods] int NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [WorkCentreID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [MFG_RoutingOperation] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [OperationNo] int NOT NULL DEFAULT 0,
+    [WorkCentreID] bigint NOT NULL DEFAULT 0,
+    [OperationDesc] nvarchar(255) NULL,
+    [SetupHours] decimal(18,6) NOT NULL DEFAULT 0,
+    [FabricationHours] decimal(18,6) NOT NULL DEFAULT 0,
+    [RoutingDetailID] bigint NOT NULL DEFAULT 0,
+    [BOMNodeID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [Quantity] float NOT NULL DEFAULT 0,
+    [ProductDesc] nvarchar(255) NULL,
+    [ProcessUnitCost] float NOT NULL DEFAULT 0,
+    [ProcessTotalCost] float NOT NULL DEFAULT 0,
+    [DrawingReference] nvarchar(255) NULL,
+    [UnitLength] decimal(18,6) NOT NULL DEFAULT 0,
+    [UnitWidth] decimal(18,6) NOT NULL DEFAULT 0,
+    [UnitCount] decimal(18,6) NOT NULL DEFAULT 0,
+    [OperationTypeID] bigint NOT NULL DEFAULT 0,
+    [CommentID] bigint NOT NULL DEFAULT 0,
+    [BlockText] nvarchar(max) NULL,
+    [MoveTo] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [MFG_StdComment] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [BlockText] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [MFG_StdComment_ML] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StdCommentID] bigint NOT NULL DEFAULT 0,
+    [LanguageID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MFG_TimeCard] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [JobID] bigint NOT NULL DEFAULT 0,
+    [EmployeeID] bigint NOT NULL DEFAULT 0,
+    [WorkCentreID] bigint NOT NULL DEFAULT 0,
+    [TimeCardDate] datetime NULL,
+    [NormalHours] float NOT NULL DEFAULT 0,
+    [TimeHalfHours] float NOT NULL DEFAULT 0,
+    [DoubleHours] float NOT NULL DEFAULT 0,
+    [UpdatedFlag] int NOT NULL DEFAULT 0,
+    [BatchCardID] bigint NOT NULL DEFAULT 0,
+    [ShiftID] bigint NOT NULL DEFAULT 0,
+    [WorkedFullShiftFlag] int NOT NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [DateUpdated] datetime NULL,
+    [UpdatedByID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MFG_WorkCentreBins] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BinLocationFromID] bigint NOT NULL DEFAULT 0,
+    [BinLocationToID] bigint NOT NULL DEFAULT 0,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [WorkCentreID] bigint NOT NULL DEFAULT 0,
+    [Ranking] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [QA_MasterProperties] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SectionPID] bigint NOT NULL DEFAULT 0,
+    [CategoryPID] bigint NOT NULL DEFAULT 0,
+    [SectionText] nvarchar(255) NULL,
+    [CategoryText] nvarchar(255) NULL,
+    [Property] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [ValueTypePID] bigint NOT NULL DEFAULT 0,
+    [ExampleTextValue] nvarchar(255) NULL,
+    [ValueRequiredFlag] int NOT NULL DEFAULT 0,
+    [DisplayOrder] float NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [ShortDesc] nvarchar(255) NULL,
+    [UnitTypeID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [QA_PropertySet] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL
+)
+GO
+
+CREATE TABLE [QA_PropertySetLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PropertySetID] bigint NOT NULL DEFAULT 0,
+    [LineNo] int NOT NULL DEFAULT 0,
+    [MasterPropertyID] bigint NOT NULL DEFAULT 0,
+    [DisplayOrder] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [QA_PropertyValue] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [SupplierID] bigint NOT NULL DEFAULT 0,
+    [Serial_Batch] nvarchar(255) NULL,
+    [MfgDate] datetime NULL,
+    [UseByDate] datetime NULL,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [QA_PropertyValueLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PropertyValueID] bigint NOT NULL DEFAULT 0,
+    [MasterPropertyID] bigint NOT NULL DEFAULT 0,
+    [LineNo] int NOT NULL DEFAULT 0,
+    [ValueText] nvarchar(255) NULL,
+    [ValueNumber] float NOT NULL DEFAULT 0,
+    [ValueNotes] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [QA_Question] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [ReferenceTypeID] bigint NOT NULL DEFAULT 0,
+    [Question] nvarchar(255) NULL,
+    [AnswerType] int NOT NULL DEFAULT 0,
+    [ExpectedAnswerFrom] float NOT NULL DEFAULT 0,
+    [ExpectedAnswerTo] float NOT NULL DEFAULT 0,
+    [AnswerRequiredFlag] int NOT NULL DEFAULT 0,
+    [SpawnCorrectQuestionID] bigint NOT NULL DEFAULT 0,
+    [SpawnIncorrectQuestionID] bigint NOT NULL DEFAULT 0,
+    [IncorrectPrompt] nvarchar(255) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [LastUpdatedByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [DataFieldLinkID] bigint NOT NULL DEFAULT 0,
+    [IncorrectAnswerGradeID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [QA_QuestionSetLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [QuestionSetID] bigint NOT NULL DEFAULT 0,
+    [LineNo] int NOT NULL DEFAULT 0,
+    [QuestionID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [VALLATRO_BatchCardStaffEmployee] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [EmployeeID] bigint NOT NULL DEFAULT 0,
+    [EndDateTime] datetime NULL,
+    [StartDateTime] datetime NULL,
+    [WorkCentreID] bigint NOT NULL DEFAULT 0,
+    [ShiftID] bigint NOT NULL DEFAULT 0,
+    [ShiftStartDate] datetime NULL
+)
+GO
+
+CREATE TABLE [VALLATRO_BatchPlanHeader] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TopMostMasterBatchID] bigint NOT NULL DEFAULT 0,
+    [MasterBatchID] bigint NOT NULL DEFAULT 0,
+    [BatchCardID] bigint NOT NULL DEFAULT 0,
+    [UsingStartDate] datetime NULL,
+    [UsingDueDate] datetime NULL,
+    [UsingStartASAP] bigint NOT NULL DEFAULT 0,
+    [UsingHaveReadyBy] bigint NOT NULL DEFAULT 0,
+    [DateScheduleRun] datetime NULL,
+    [ScheduledByUserID] bigint NOT NULL DEFAULT 0,
+    [DateScheduleUpdated] datetime NULL,
+    [UpdatedByUserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [VALLATRO_Container] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [Type] nvarchar(255) NULL,
+    [Capacity] decimal(18,6) NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [KiloCapacityFlag] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [VALLATRO_FormulaContainer] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [FormulaID] bigint NOT NULL DEFAULT 0,
+    [ContainerID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [VALLATRO_FormulaCost] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [FormulaID] bigint NOT NULL DEFAULT 0,
+    [CostID] bigint NOT NULL DEFAULT 0,
+    [CostValue] float NOT NULL DEFAULT 0,
+    [ParentProductID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [VALLATRO_FormulaHistory] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [LogWhen] datetime NULL,
+    [Action] bigint NOT NULL DEFAULT 0,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [FormulaID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+
 -- Messaging and integration: e-mail, notifications, imports
+
+-- Report printing: report designs and their images (clsPrintingFormat, clsPrintingFormat_ML,
+-- clsPrinting, clsImages), which report each form prints (clsFormsReportFormat, clsLANTAVIAForms),
+-- and the schedules of timed tasks (clsTaskSchedule, clsTaskScheduleDayTime, cls_MELNEREX_Schedule).
+CREATE TABLE [PrintingFormat] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Name] nvarchar(255) NULL,
+    [Report] nvarchar(max) NULL,
+    [SQL_Statement] nvarchar(max) NULL,
+    [LastUpdated] datetime NULL,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [IsModified] int NOT NULL DEFAULT 0,
+    [DoNotRelease] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PrintingFormat_ML] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PrintingFormatID] bigint NOT NULL DEFAULT 0,
+    [Report] nvarchar(max) NULL,
+    [LanguageID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [Images] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Name] nvarchar(255) NULL,
+    [Filename] nvarchar(255) NULL,
+    [ImageContent] varbinary(max) NULL,
+    [Width] float NOT NULL DEFAULT 0,
+    [Height] float NOT NULL DEFAULT 0,
+    [Size] float NOT NULL DEFAULT 0,
+    [ReleaseTypeID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [DateEntered] datetime NULL
+)
+GO
+
+CREATE TABLE [PrintingImage] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PrintingFormatID] bigint NOT NULL DEFAULT 0,
+    [ImageID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FormsReportFormat] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SystemModuleID] bigint NOT NULL DEFAULT 0,
+    [ReportItemID] bigint NOT NULL DEFAULT 0,
+    [UseReportFormatID] bigint NOT NULL DEFAULT 0,
+    [MELNEREXFormID] bigint NOT NULL DEFAULT 0,
+    [DefaultOutputTypeID] bigint NOT NULL DEFAULT 0,
+    [FormOverrideID] bigint NOT NULL DEFAULT 0,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [UpdatedByID] bigint NOT NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [DateUpdated] datetime NULL,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [TaskSchedule] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TaskType] int NOT NULL DEFAULT 0,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NULL,
+    [Enabled] int NOT NULL DEFAULT 0,
+    [RunNow] int NOT NULL DEFAULT 0,
+    [RunNowRequested] datetime NULL,
+    [DateLastRun] datetime NULL,
+    [DateLastRunCompleted] datetime NULL,
+    [DateLastRunSkipped] datetime NULL
+)
+GO
+
+CREATE TABLE [TaskScheduleDayTime] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TaskScheduleID] bigint NOT NULL DEFAULT 0,
+    [SchedDay] int NOT NULL DEFAULT 0,
+    [DayOfWeek] int NOT NULL DEFAULT 0,
+    [TimeFrom] nvarchar(20) NULL,
+    [TimeTo] nvarchar(20) NULL,
+    [ShortMonthDayActionID] bigint NOT NULL DEFAULT 0,
+    [WeekendActionID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TaskScheduleConfig] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TaskScheduleID] bigint NOT NULL DEFAULT 0,
+    [ConfigKey] nvarchar(100) NULL,
+    [ConfigValue] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [TaskScheduleGroups] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TaskScheduleID] bigint NOT NULL DEFAULT 0,
+    [ScheduledTaskGroupID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+-- The views every report form reads beside its data (clsLANTAVIAForms, clsMELNEREX_Common):
+-- the company's details with its postal address, the same for Bookstore installs, and one row
+-- a user for the "Print Info" table, which the query filters by UserID.
+CREATE VIEW [_ivCompanyInfo] AS
+SELECT [CompanyInfo].[ID], [CompanyInfo].[Name], [CompanyInfo].[TradingName],
+       [Address].[Address], [Address].[Suburb], [Address].[State], [Address].[Postcode] AS [PostCode],
+       [CompanyInfo].[PostalContact], [CompanyInfo].[OperationContact], [CompanyInfo].[TelephoneNo],
+       [CompanyInfo].[FaxNo], [CompanyInfo].[EmailAddress], [CompanyInfo].[ABN], [CompanyInfo].[WebAddress],
+       [CompanyInfo].[CompBranch]
+FROM [CompanyInfo]
+LEFT JOIN [Address] ON [Address].[ID] = [CompanyInfo].[PostalAddressID]
+GO
+
+CREATE VIEW [_ivCompanyInfo_Thai] AS
+SELECT * FROM [_ivCompanyInfo]
+GO
+
+CREATE VIEW [_ivPrintInfo] AS
+SELECT [ID] AS [UserID], [Username], [Name], GETDATE() AS [PrintDate]
+FROM [User]
+GO
+
+-- Imports: templates that map a file's columns to system fields, code mappings, and the
+-- parameter descriptions (each parameter list's fields and what they reference) that imports and
+-- sync read (clsImportTemplate, clsImportTemplateMapping, clsImportMapping, clsImportTemplates,
+-- clsParamVar, clsSync, clsSyncConfig).
+CREATE TABLE [ImportTemplate] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Name] nvarchar(255) NULL,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [FileType] int NOT NULL DEFAULT 0,
+    [FileStructure] int NOT NULL DEFAULT 0,
+    [ImportType] int NOT NULL DEFAULT 0,
+    [IsDefault] int NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [GroupByColumnName] nvarchar(255) NULL,
+    [CreatedDate] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [LastUpdatedBy] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ImportTemplateMapping] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ImportTemplateID] bigint NOT NULL DEFAULT 0,
+    [LineType] int NOT NULL DEFAULT 0,
+    [SourceName] nvarchar(255) NULL,
+    [SystemField] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [ImportMapping] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [MappingType] int NOT NULL DEFAULT 0,
+    [MappingData] nvarchar(255) NULL,
+    [Description] nvarchar(255) NULL,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [Numfield1] float NOT NULL DEFAULT 0,
+    [Flagfield1] int NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [CreatedDate] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdatedDate] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ParamDescHeader] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ParamName] nvarchar(100) NULL,
+    [Description] nvarchar(255) NULL,
+    [Editable] int NOT NULL DEFAULT 1,
+    [PartlyEditableFlag] int NOT NULL DEFAULT 0,
+    [GroupID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [OrderBy] nvarchar(255) NULL,
+    [Notes] nvarchar(max) NULL,
+    [EnteredDate] datetime NULL,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUpdatedByID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ParamDescField] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ParamDescHeaderID] bigint NOT NULL DEFAULT 0,
+    [FieldType] int NOT NULL DEFAULT 0,
+    [FieldCounter] int NOT NULL DEFAULT 0,
+    [Mandatory] int NOT NULL DEFAULT 0,
+    [Position] int NOT NULL DEFAULT 0,
+    [Width] int NOT NULL DEFAULT 0,
+    [Height] int NOT NULL DEFAULT 0,
+    [ShowInList] int NOT NULL DEFAULT 0,
+    [ReferenceFlag] int NOT NULL DEFAULT 0,
+    [RefParamID] bigint NOT NULL DEFAULT 0,
+    [RefNonParamID] bigint NOT NULL DEFAULT 0,
+    [UniqueFlag] int NOT NULL DEFAULT 0,
+    [UserMaintainableFlag] int NOT NULL DEFAULT 0,
+    [Name] nvarchar(255) NULL,
+    [Comments] nvarchar(max) NULL,
+    [DateFormat] nvarchar(50) NULL
+)
+GO
+
+-- The web and file exports' log of each notification sent (clsNotificationLog), and the
+-- receivers of each SMS in the SMS log (clsSendSMS and its providers).
+CREATE TABLE [NotificationLog] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [NotificationID] bigint NOT NULL DEFAULT 0,
+    [DocumentTypeID] bigint NOT NULL DEFAULT 0,
+    [DocumentID] bigint NOT NULL DEFAULT 0,
+    [HTTPStatusCode] int NOT NULL DEFAULT 0,
+    [Request] nvarchar(max) NULL,
+    [Response] nvarchar(max) NULL,
+    [Message] nvarchar(max) NULL,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [CreateByID] bigint NOT NULL DEFAULT 0,
+    [CreateDate] datetime NULL
+)
+GO
+
+CREATE TABLE [SMSLogLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SMSLogID] bigint NOT NULL DEFAULT 0,
+    [TelephoneNo] nvarchar(50) NULL,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [ExternalMessageID] nvarchar(255) NULL,
+    [ErrorMessage] nvarchar(max) NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL
+)
+GO
+
+-- Telephone numbers of debtors, creditors, users and the like (ReferenceType and ReferenceID
+-- name the owner; clsTelephone).
+CREATE TABLE [Telephone] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TelephoneTypeID] bigint NOT NULL DEFAULT 0,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [ReferenceType] int NOT NULL DEFAULT 0,
+    [TelephoneNo] nvarchar(50) NULL,
+    [IsDefault] int NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NULL
+)
+GO
+
+-- Data Wizard (MELNEREX): builders with their views and fields, reports with their columns and
+-- criteria, the user views, and per-record form overrides (clsMELNEREX_*, cls_MELNEREX_*).
+CREATE TABLE [MELNEREX_Builder] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Name] nvarchar(255) NULL,
+    [Description] nvarchar(max) NULL,
+    [UseManualSQLString] int NOT NULL DEFAULT 0,
+    [ManualSQLString] nvarchar(max) NULL,
+    [dxFilterString] nvarchar(max) NULL,
+    [sqlFilterString] nvarchar(max) NULL,
+    [TypeID] bigint NOT NULL DEFAULT 0,
+    [IsModified] int NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [CreatedDate] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [ModuleID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MELNEREX_Builder_View] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Name] nvarchar(255) NULL,
+    [MELNEREXBuilderID] bigint NOT NULL DEFAULT 0,
+    [ViewAlias] nvarchar(255) NULL,
+    [ViewOrder] int NOT NULL DEFAULT 0,
+    [JoinType] int NOT NULL DEFAULT 0,
+    [JoinToViewID] bigint NOT NULL DEFAULT 0,
+    [JoinToField] nvarchar(255) NULL,
+    [JoinFromField] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [MELNEREX_Builder_Field] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [MELNEREXBuilderID] bigint NOT NULL DEFAULT 0,
+    [MELNEREXBuilderViewID] bigint NOT NULL DEFAULT 0,
+    [Name] nvarchar(255) NULL,
+    [FieldAlias] nvarchar(255) NULL,
+    [IncludeInSearch] int NOT NULL DEFAULT 0,
+    [AdvancedSearchType] int NOT NULL DEFAULT 0,
+    [TotalPerPage] int NOT NULL DEFAULT 0,
+    [DefaultSearch] int NOT NULL DEFAULT 0,
+    [FieldOrder] int NOT NULL DEFAULT 0,
+    [SortBy] int NOT NULL DEFAULT 0,
+    [SortAscending] int NOT NULL DEFAULT 0,
+    [SupressInReport] int NOT NULL DEFAULT 0,
+    [TotalFunction] int NOT NULL DEFAULT 0,
+    [SortOrder] int NOT NULL DEFAULT 0,
+    [Width] int NOT NULL DEFAULT 0,
+    [SqlDataType] int NOT NULL DEFAULT 0,
+    [IsVirtual] int NOT NULL DEFAULT 0,
+    [VirtualString] nvarchar(255) NULL,
+    [DisplayFormat] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [MELNEREX_Report] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [MELNEREXBuilderID] bigint NOT NULL DEFAULT 0,
+    [Name] nvarchar(255) NULL,
+    [Description] nvarchar(max) NULL,
+    [OperatorType] int NOT NULL DEFAULT 0,
+    [TypeID] bigint NOT NULL DEFAULT 0,
+    [IsModified] int NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [CreatedDate] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [ExportXLSX] int NOT NULL DEFAULT 0,
+    [ExportPDF] int NOT NULL DEFAULT 0,
+    [ExportHTML] int NOT NULL DEFAULT 0,
+    [ExportTXT] int NOT NULL DEFAULT 0,
+    [ExportFileName] nvarchar(255) NULL,
+    [ExportTXTFieldSeperator] nvarchar(255) NULL,
+    [ExportFileExtension] nvarchar(255) NULL,
+    [ExportTXTFileIncludesHeaders] int NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [AutoRowHeight] int NOT NULL DEFAULT 0,
+    [FitColumnsToWindow] int NOT NULL DEFAULT 0,
+    [ShowGroupFooters] int NOT NULL DEFAULT 0,
+    [ModuleID] bigint NOT NULL DEFAULT 0,
+    [ExportFilePath] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [MELNEREX_Report_Column] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [MELNEREXReportID] bigint NOT NULL DEFAULT 0,
+    [ColumnName] nvarchar(255) NULL,
+    [AbsoluteIndex] int NOT NULL DEFAULT 0,
+    [VisibleIndex] int NOT NULL DEFAULT 0,
+    [ColumnTypeName] nvarchar(255) NULL,
+    [FormatString] nvarchar(255) NULL,
+    [GroupIndex] int NOT NULL DEFAULT 0,
+    [GroupInterval] nvarchar(255) NULL,
+    [HeaderDisplayFormat] nvarchar(255) NULL,
+    [HeaderSummaryType] int NOT NULL DEFAULT 0,
+    [HeaderFormat] nvarchar(255) NULL,
+    [FooterName] nvarchar(255) NULL,
+    [FooterSummaryType] int NOT NULL DEFAULT 0,
+    [FooterFormat] nvarchar(255) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [ColumnWidth] int NOT NULL DEFAULT 0,
+    [ColumnSummaryType] int NOT NULL DEFAULT 0,
+    [ColumnSummaryFormat] nvarchar(255) NULL,
+    [Sortorder] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MELNEREX_Report_Criteria] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [MELNEREXReportID] bigint NOT NULL DEFAULT 0,
+    [IsMainCriteria] int NOT NULL DEFAULT 0,
+    [FieldAlias] nvarchar(255) NULL,
+    [SearchTypeEnum] int NOT NULL DEFAULT 0,
+    [SearchString] nvarchar(255) NULL,
+    [RangeFrom] nvarchar(255) NULL,
+    [RangeTo] nvarchar(255) NULL,
+    [UseFromDate] int NOT NULL DEFAULT 0,
+    [DateFrom] datetime NULL,
+    [UseToDate] int NOT NULL DEFAULT 0,
+    [DateTo] datetime NULL,
+    [SqlDataType] int NOT NULL DEFAULT 0,
+    [AdvancedSearchType] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MELNEREX_View] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Name] nvarchar(255) NULL,
+    [Description] nvarchar(max) NULL,
+    [SQL_Statement] nvarchar(max) NULL,
+    [Notes] nvarchar(max) NULL,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [DateEntered] datetime NULL
+)
+GO
+
+CREATE TABLE [MELNEREX_FormsOverride] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ReportItemID] bigint NOT NULL DEFAULT 0,
+    [OverrideID] bigint NOT NULL DEFAULT 0,
+    [RefTypeID] bigint NOT NULL DEFAULT 0,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [MELNEREXFormID] bigint NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [CreatedDate] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdatedDate] datetime NULL,
+    [LastUpdatedByID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+-- Timed tasks and imports: task runs with their exceptions and actions, column mappings of
+-- imported files, file transfer steps, the automated test set-up (clsTaskHeader, clsTaskException,
+-- clsTaskActions, clsTaskColumnMapping*, clsDT_Action, clsTaskSchedulerTestConfiguration).
+CREATE TABLE [TaskHeader] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TaskScheduleID] bigint NOT NULL DEFAULT 0,
+    [TaskTypeID] bigint NOT NULL DEFAULT 0,
+    [ProcessStart] datetime NULL,
+    [Processed] int NOT NULL DEFAULT 0,
+    [Exceptions] int NOT NULL DEFAULT 0,
+    [ProcessEnd] datetime NULL,
+    [FileName] nvarchar(255) NULL,
+    [Report] nvarchar(max) NULL,
+    [Warnings] int NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TaskException] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TaskHeaderID] bigint NOT NULL DEFAULT 0,
+    [FileLineNo] bigint NOT NULL DEFAULT 0,
+    [Exception] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [TaskActions] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ActionType] int NOT NULL DEFAULT 0,
+    [ReferenceType] int NOT NULL DEFAULT 0,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [Status] int NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [ProcessedDate] datetime NULL,
+    [Notes] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [TaskColumnMappingHeader] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ScheduledTaskID] bigint NOT NULL DEFAULT 0,
+    [PrincipalID] bigint NOT NULL DEFAULT 0,
+    [FileFormat] nvarchar(255) NULL,
+    [CreatedDate] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUpdatedByID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [TaskColumnMapping] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [HeaderID] bigint NOT NULL DEFAULT 0,
+    [ColumnID] bigint NOT NULL DEFAULT 0,
+    [ColumnIn] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [DT_Action] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Action] bigint NOT NULL DEFAULT 0,
+    [IPAddress] nvarchar(255) NULL,
+    [JobID] bigint NOT NULL DEFAULT 0,
+    [Password] nvarchar(255) NULL,
+    [PortNo] int NOT NULL DEFAULT 0,
+    [SequenceNo] int NOT NULL DEFAULT 0,
+    [SourceDirectory] nvarchar(255) NULL,
+    [SourceFile] nvarchar(255) NULL,
+    [TargetDirectory] nvarchar(255) NULL,
+    [TargetFile] nvarchar(255) NULL,
+    [TransferType] int NOT NULL DEFAULT 0,
+    [Username] nvarchar(255) NULL,
+    [UseSSLEncryption] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [DT_ActionType] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Enum] int NOT NULL DEFAULT 0,
+    [Code] nvarchar(50) NULL
+)
+GO
+
+CREATE TABLE [DT_TransferType] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Enum] int NOT NULL DEFAULT 0,
+    [Code] nvarchar(50) NULL
+)
+GO
+
+CREATE TABLE [SYS_TaskScheduleAutomatedTestConfiguration] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TestName] nvarchar(255) NULL,
+    [XMLSettingsFileName] nvarchar(255) NULL,
+    [Database] nvarchar(255) NULL,
+    [SchedulerInstance] nvarchar(255) NULL,
+    [TaskName] nvarchar(255) NULL,
+    [ClassName] nvarchar(255) NULL,
+    [InputFilePath] nvarchar(255) NULL,
+    [OutputFilePath] nvarchar(255) NULL,
+    [CompareOutputFilePath] nvarchar(255) NULL,
+    [ClientName] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [EDI_ProcessingLog] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DocumentID] bigint NOT NULL DEFAULT 0,
+    [EDIType] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [DataMapDesignLayout] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Attribute] nvarchar(255) NULL,
+    [DataMapSelectID] bigint NOT NULL DEFAULT 0,
+    [TableName] nvarchar(255) NULL,
+    [TableTypeEnum] int NOT NULL DEFAULT 0,
+    [Value] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [EventSetupTemplate] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Active] int NOT NULL DEFAULT 1,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [TemplateName] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [WebUserPasswordRequest] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [WebUserID] bigint NOT NULL DEFAULT 0,
+    [RequestID] uniqueidentifier NULL,
+    [RequestDateTime] datetime NULL
+)
+GO
+
+-- System: menus and their icons, login and reprint audits, archiving, numbers, barcodes, serial
+-- ports, saved selections, widgets, release notes, time zones, address corrections, documents.
+CREATE TABLE [MenuStructure] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [GUID] uniqueidentifier NULL,
+    [MenuItemTypeEnum] int NOT NULL DEFAULT 0,
+    [MenuName] nvarchar(255) NULL,
+    [CustomDocumentID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(max) NULL,
+    [SortingPosition] int NOT NULL DEFAULT 0,
+    [ParentID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastNTUserName] nvarchar(255) NULL,
+    [LastUpdatedID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [SuperUserOnly] int NOT NULL DEFAULT 0,
+    [Level] int NOT NULL DEFAULT 0,
+    [CustomCreatedByID] bigint NOT NULL DEFAULT 0,
+    [CustomDateCreated] datetime NULL,
+    [CustomUpdatedByID] bigint NOT NULL DEFAULT 0,
+    [CustomDateUpdated] datetime NULL,
+    [SearchField1Text] nvarchar(max) NULL,
+    [ImageNameID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [MenuIcon] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ThemeID] bigint NOT NULL DEFAULT 0,
+    [ImageNameID] bigint NOT NULL DEFAULT 0,
+    [ImageData] varbinary(max) NULL,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [MimeType] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [LoginAudit] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [IPAddress] nvarchar(255) NULL,
+    [MachineName] nvarchar(255) NULL,
+    [VersionNumber] nvarchar(255) NULL,
+    [LoginTime] datetime NULL,
+    [LogoutTime] datetime NULL,
+    [ScreenWidth] int NOT NULL DEFAULT 0,
+    [ScreenHeight] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [RePrintAuditLog] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ReportItem] int NOT NULL DEFAULT 0,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [ReprintReasonID] bigint NOT NULL DEFAULT 0,
+    [ManualReason] nvarchar(255) NULL,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [AuthorisationUserID] bigint NOT NULL DEFAULT 0,
+    [PrintWhen] datetime NULL,
+    [PrintCount] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ScriptErrors] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ErrorDescription] nvarchar(max) NULL,
+    [DocumentNo] nvarchar(50) NULL,
+    [DocumentType] int NOT NULL DEFAULT 0,
+    [WhenLogged] datetime NULL
+)
+GO
+
+CREATE TABLE [ArchiveSetup] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ArchiveDatabaseName] nvarchar(255) NULL,
+    [LinkedServerName] nvarchar(255) NULL,
+    [IPAddress] nvarchar(255) NULL,
+    [PortNo] int NOT NULL DEFAULT 0,
+    [UserName] nvarchar(255) NULL,
+    [Password] nvarchar(255) NULL,
+    [LastRunDate] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ArchiveTableGroup] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(max) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [ModuleID] bigint NOT NULL DEFAULT 0,
+    [AlwaysPurgeOnlyFlag] int NOT NULL DEFAULT 0,
+    [PurgeOnlyDefaultFlag] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [ArchiveGroupSetup] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ArchiveTableGroupID] bigint NOT NULL DEFAULT 0,
+    [MonthsToKeep] int NOT NULL DEFAULT 0,
+    [ArchiveFlag] int NOT NULL DEFAULT 0,
+    [PurgeOnlyFlag] int NOT NULL DEFAULT 0,
+    [LastArchiveSucceededFlag] int NOT NULL DEFAULT 0,
+    [LastArchivedDate] datetime NULL,
+    [ArchivedUpToDate] datetime NULL,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [ArchiveTable] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ArchiveTableGroupID] bigint NOT NULL DEFAULT 0,
+    [GroupMasterFlag] int NOT NULL DEFAULT 0,
+    [IsModified] int NOT NULL DEFAULT 0,
+    [TableName] nvarchar(255) NULL,
+    [ParentTableName] nvarchar(255) NULL,
+    [ParentFieldName] nvarchar(255) NULL,
+    [ChildFieldName] nvarchar(255) NULL,
+    [ArchiveDateFieldName] nvarchar(255) NULL,
+    [ArchiveInActiveOnlyFlag] int NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [CommonNumber] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DocNumber] nvarchar(50) NULL,
+    [WhenGenerated] datetime NULL
+)
+GO
+
+CREATE TABLE [BarcodeNumber] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Barcode] nvarchar(255) NULL,
+    [WhenGenerated] datetime NULL
+)
+GO
+
+CREATE TABLE [BarCodeInfo] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Name] nvarchar(255) NULL,
+    [Symbology] int NOT NULL DEFAULT 0,
+    [CharSet] int NOT NULL DEFAULT 0,
+    [ShowText] int NOT NULL DEFAULT 0,
+    [AutoModule] int NOT NULL DEFAULT 0,
+    [ModuleWidth] decimal(18,6) NOT NULL DEFAULT 0,
+    [Width] decimal(18,6) NOT NULL DEFAULT 0,
+    [Height] decimal(18,6) NOT NULL DEFAULT 0,
+    [Orientation] int NOT NULL DEFAULT 0,
+    [Alignment] int NOT NULL DEFAULT 0,
+    [FontSize] decimal(18,6) NOT NULL DEFAULT 0,
+    [ShowParentheses] int NOT NULL DEFAULT 0,
+    [FontStyle] int NOT NULL DEFAULT 0,
+    [TextAlignment] int NOT NULL DEFAULT 0,
+    [Font] nvarchar(255) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [IsModified] int NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [UserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [BarCodeRead] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Active] int NOT NULL DEFAULT 1,
+    [CanBeCustomerProductCode] int NOT NULL DEFAULT 0,
+    [CanBeSupplierProductCode] int NOT NULL DEFAULT 0,
+    [CharForBatchDate] nvarchar(255) NULL,
+    [CharForBatchLot] nvarchar(255) NULL,
+    [CharForGrade] nvarchar(255) NULL,
+    [CharForProduct] nvarchar(255) NULL,
+    [CharForProductBarcode] nvarchar(255) NULL,
+    [CharForProductPart2] nvarchar(255) NULL,
+    [CharForProductPart3] nvarchar(255) NULL,
+    [CharForProductPart4] nvarchar(255) NULL,
+    [CharForQuantity] nvarchar(255) NULL,
+    [CharForSerialNo] nvarchar(255) NULL,
+    [CharForUOM] nvarchar(255) NULL,
+    [CharForUseBy] nvarchar(255) NULL,
+    [Code] nvarchar(255) NULL,
+    [DefinitionDisplay] nvarchar(max) NULL,
+    [Description] nvarchar(max) NULL,
+    [LastUpdated] datetime NULL,
+    [LongDescription] nvarchar(max) NULL,
+    [MapConstants] nvarchar(255) NULL,
+    [MapFields] nvarchar(255) NULL,
+    [MaxLength] int NOT NULL DEFAULT 0,
+    [MinLength] int NOT NULL DEFAULT 0,
+    [SpecificPrincipalID] bigint NOT NULL DEFAULT 0,
+    [SpecificSupplierID] bigint NOT NULL DEFAULT 0,
+    [UserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [UnmatchedBarcodes] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Barcode] nvarchar(255) NULL,
+    [BarcodeScanLogID] bigint NOT NULL DEFAULT 0,
+    [ScanWhen] datetime NULL
+)
+GO
+
+CREATE TABLE [ComPortCommands] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BufferSize] int NOT NULL DEFAULT 0,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(max) NULL,
+    [ComPort] nvarchar(255) NULL,
+    [BaudRate] nvarchar(255) NULL,
+    [Databits] nvarchar(255) NULL,
+    [Parity] nvarchar(255) NULL,
+    [StopBits] nvarchar(255) NULL,
+    [ComMessage] nvarchar(max) NULL,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [LastUpdated] datetime NULL,
+    [Created] datetime NULL
+)
+GO
+
+CREATE TABLE [SelectionHeader] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProgramsReference] nvarchar(255) NULL,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(max) NULL,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [SelectionDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SelectionHeaderID] bigint NOT NULL DEFAULT 0,
+    [ProgramsFieldName] nvarchar(255) NULL,
+    [FieldDescription] nvarchar(max) NULL,
+    [Value1] nvarchar(255) NULL,
+    [Value2] nvarchar(255) NULL,
+    [Value3] nvarchar(255) NULL,
+    [Value4] nvarchar(255) NULL,
+    [Value5] nvarchar(255) NULL,
+    [Value6] nvarchar(255) NULL,
+    [SelectionType] nvarchar(255) NULL,
+    [Value1ID] bigint NOT NULL DEFAULT 0,
+    [Value2ID] bigint NOT NULL DEFAULT 0,
+    [Value3ID] bigint NOT NULL DEFAULT 0,
+    [Value4ID] bigint NOT NULL DEFAULT 0,
+    [Value5ID] bigint NOT NULL DEFAULT 0,
+    [Value6ID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [Widget] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(max) NULL,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [DateEntered] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [WidgetLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [WidgetID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [Textifled1] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [ReleaseNotes] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TFSChangeSetID] int NOT NULL DEFAULT 0,
+    [DeveloperText] nvarchar(max) NULL,
+    [ClientText] nvarchar(max) NULL,
+    [clientprefs] nvarchar(255) NULL,
+    [ChangeDate] datetime NULL,
+    [VersionNo] nvarchar(255) NULL,
+    [ModuleName] nvarchar(255) NULL,
+    [UserName] nvarchar(255) NULL,
+    [Screen] nvarchar(255) NULL,
+    [Bug] bit NOT NULL DEFAULT 0,
+    [QANotes] nvarchar(max) NULL,
+    [LPTaskURL] nvarchar(255) NULL,
+    [LANTAVIASupportNo] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [TimeZone] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Offset] int NOT NULL DEFAULT 0,
+    [DSTUsedFlag] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TimeZoneDSTDate] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TimeZoneID] bigint NOT NULL DEFAULT 0,
+    [StartDate] datetime NULL,
+    [EndDate] datetime NULL
+)
+GO
+
+CREATE TABLE [AddressCorrection] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Name] nvarchar(255) NULL,
+    [Address] nvarchar(255) NULL,
+    [Suburb] nvarchar(255) NULL,
+    [PostCode] nvarchar(255) NULL,
+    [StateCode] nvarchar(255) NULL,
+    [CountryCode] nvarchar(255) NULL,
+    [StateIDFix] bigint NOT NULL DEFAULT 0,
+    [CountryIDFix] bigint NOT NULL DEFAULT 0,
+    [NameFix] nvarchar(255) NULL,
+    [AddressFix] nvarchar(255) NULL,
+    [SuburbFix] nvarchar(255) NULL,
+    [PostCodeFix] nvarchar(255) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [OpenTimes] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Type] int NOT NULL DEFAULT 0,
+    [SenderReceiverID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(max) NULL,
+    [StartDayEnum] int NOT NULL DEFAULT 0,
+    [StartTime] datetime NULL,
+    [StartDayID] bigint NOT NULL DEFAULT 0,
+    [EndDayEnum] int NOT NULL DEFAULT 0,
+    [EndTime] datetime NULL,
+    [EndDayID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SenderReceiverDepot] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SenderReceiverID] bigint NOT NULL DEFAULT 0,
+    [DepotID] bigint NOT NULL DEFAULT 0,
+    [AreaID] bigint NOT NULL DEFAULT 0,
+    [Distance] float NOT NULL DEFAULT 0,
+    [IsDefault] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SignatureImage] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ImageContent] varbinary(max) NULL,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [ReferenceTypeEnum] int NOT NULL DEFAULT 0,
+    [InvoiceID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [DocumentMaster] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CRMNoteID] bigint NOT NULL DEFAULT 0,
+    [DocumentPath] nvarchar(255) NULL,
+    [DocumentName] nvarchar(255) NULL,
+    [CreateByID] bigint NOT NULL DEFAULT 0,
+    [CreateDate] datetime NULL,
+    [GroupID] bigint NOT NULL DEFAULT 0,
+    [ReferenceID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [DocumentFile] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [LocalName] nvarchar(255) NULL,
+    [NameOnServer] nvarchar(255) NULL,
+    [SavedDate] datetime NULL,
+    [Version] int NOT NULL DEFAULT 0,
+    [DocumentFileType] nvarchar(255) NULL,
+    [Description] nvarchar(max) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [Documentation] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DocumentationNo] nvarchar(255) NULL,
+    [DocumentationType] int NOT NULL DEFAULT 0,
+    [ModuleID] bigint NOT NULL DEFAULT 0,
+    [VersionStart] float NOT NULL DEFAULT 0,
+    [VersionEnd] float NOT NULL DEFAULT 0,
+    [InternalUse] int NOT NULL DEFAULT 0,
+    [Name] nvarchar(255) NULL,
+    [Notes] nvarchar(max) NULL,
+    [Documentation] nvarchar(255) NULL,
+    [Status] int NOT NULL DEFAULT 0,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [LastUpdatedID] bigint NOT NULL DEFAULT 0,
+    [LastUpdatedDate] datetime NULL
+)
+GO
+
+CREATE TABLE [DG_EPGDocument] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Document] varbinary(max) NULL,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(max) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [DateEntered] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [ThirdPartyDocument] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [BillToAccount] nvarchar(255) NULL,
+    [CreatePDF] int NOT NULL DEFAULT 0,
+    [Currency] nvarchar(255) NULL,
+    [DateCreated] datetime NULL,
+    [DiscountPercent] decimal(18,6) NOT NULL DEFAULT 0,
+    [DiscountTotal] decimal(18,6) NOT NULL DEFAULT 0,
+    [DocumentStorageCatID] bigint NOT NULL DEFAULT 0,
+    [DueDateText] nvarchar(max) NULL,
+    [HeaderNote] nvarchar(max) NULL,
+    [FooterNote] nvarchar(max) NULL,
+    [LastUpdated] datetime NULL,
+    [LinkedToDocReference] bigint NOT NULL DEFAULT 0,
+    [OurDebtorID] bigint NOT NULL DEFAULT 0,
+    [OurDocReferenceID] bigint NOT NULL DEFAULT 0,
+    [OurDocReferenceType] int NOT NULL DEFAULT 0,
+    [SubTotal] decimal(18,6) NOT NULL DEFAULT 0,
+    [InvoiceDate] datetime NULL,
+    [InvoiceNumber] nvarchar(255) NULL,
+    [OrderNumber] nvarchar(255) NULL,
+    [Warehouse] nvarchar(255) NULL,
+    [BillToAddressID] bigint NOT NULL DEFAULT 0,
+    [BillToName] nvarchar(255) NULL,
+    [BillToContactName] nvarchar(255) NULL,
+    [BillToTelephoneNo] nvarchar(255) NULL,
+    [DestinationAddressID] bigint NOT NULL DEFAULT 0,
+    [DestinationName] nvarchar(255) NULL,
+    [Carrier] nvarchar(255) NULL,
+    [SalesRep] nvarchar(255) NULL,
+    [PaymentTerms] nvarchar(255) NULL,
+    [TaxTotal] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [ThirdPartyDocumentLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductNumber] nvarchar(255) NULL,
+    [ProductDescription] nvarchar(max) NULL,
+    [Quantity] float NOT NULL DEFAULT 0,
+    [ThirdPartyDocumentID] bigint NOT NULL DEFAULT 0,
+    [ProductWarehouse] nvarchar(255) NULL,
+    [UnitOfMeasure] nvarchar(255) NULL,
+    [UnitPrice] decimal(18,6) NOT NULL DEFAULT 0,
+    [PriceUOM] nvarchar(255) NULL,
+    [DiscountPercent] decimal(18,6) NOT NULL DEFAULT 0,
+    [SubTotal] decimal(18,6) NOT NULL DEFAULT 0,
+    [TaxTotal] decimal(18,6) NOT NULL DEFAULT 0,
+    [TotalAmount] decimal(18,6) NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [RMS_Records] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [RecordNo] nvarchar(255) NULL,
+    [Title] nvarchar(255) NULL,
+    [Subject] nvarchar(255) NULL,
+    [Reference] nvarchar(255) NULL,
+    [Creator] nvarchar(255) NULL,
+    [BarCode] nvarchar(255) NULL,
+    [RFID] nvarchar(255) NULL,
+    [Description] nvarchar(max) NULL,
+    [ParentID] bigint NOT NULL DEFAULT 0,
+    [ActStatusID] bigint NOT NULL DEFAULT 0,
+    [CurStatusID] bigint NOT NULL DEFAULT 0,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [LocationID] bigint NOT NULL DEFAULT 0,
+    [SignoutID] bigint NOT NULL DEFAULT 0,
+    [DueDate] datetime NULL,
+    [RecordTypeID] bigint NOT NULL DEFAULT 0,
+    [ProjectID] bigint NOT NULL DEFAULT 0,
+    [CategoryID] bigint NOT NULL DEFAULT 0,
+    [ClassificationID] bigint NOT NULL DEFAULT 0,
+    [OwnerID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [DisposalID] bigint NOT NULL DEFAULT 0,
+    [LanguageID] bigint NOT NULL DEFAULT 0,
+    [SecurityLevelID] bigint NOT NULL DEFAULT 0,
+    [Tab1ID] bigint NOT NULL DEFAULT 0,
+    [Tab2ID] bigint NOT NULL DEFAULT 0,
+    [Tab3ID] bigint NOT NULL DEFAULT 0,
+    [Tab4ID] bigint NOT NULL DEFAULT 0,
+    [Tab5ID] bigint NOT NULL DEFAULT 0,
+    [UserField1ID] bigint NOT NULL DEFAULT 0,
+    [UserField2ID] bigint NOT NULL DEFAULT 0,
+    [UserField3ID] bigint NOT NULL DEFAULT 0,
+    [UserField4ID] bigint NOT NULL DEFAULT 0,
+    [UserField5ID] bigint NOT NULL DEFAULT 0,
+    [ReservationID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [RecordImage] varbinary(max) NULL
+)
+GO
+
+-- Support desk and CRM: support notes with their lines, tasks, histories and incident details,
+-- their documents, and prospects (clsSupport*, clsIssuesEmail, clsSupportEmail, clsProspect).
+CREATE TABLE [Support_Notes] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TxnNo] nvarchar(255) NULL,
+    [TxnDate] datetime NULL,
+    [TxnTime] datetime NULL,
+    [EnteredDate] datetime NULL,
+    [EstCompDate] datetime NULL,
+    [CompletedDate] datetime NULL,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [Contact] nvarchar(255) NULL,
+    [SupplierContact] nvarchar(255) NULL,
+    [ReportedBy] nvarchar(max) NULL,
+    [AllocatedToID] bigint NOT NULL DEFAULT 0,
+    [FollowUpByID] bigint NOT NULL DEFAULT 0,
+    [CustReference] nvarchar(255) NULL,
+    [CategoryID] bigint NOT NULL DEFAULT 0,
+    [PriorityID] bigint NOT NULL DEFAULT 0,
+    [ClassID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [FinStatusID] bigint NOT NULL DEFAULT 0,
+    [ModDescription] nvarchar(max) NULL,
+    [ModDetailDescription] nvarchar(max) NULL,
+    [NoteDescription] nvarchar(max) NULL,
+    [FollowUpDescription] nvarchar(max) NULL,
+    [Detail] nvarchar(max) NULL,
+    [FixDetail] nvarchar(max) NULL,
+    [SpecificationDoc] nvarchar(255) NULL,
+    [TotalHrs] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargeableFlag] int NOT NULL DEFAULT 0,
+    [EmailedToLP] int NOT NULL DEFAULT 0,
+    [ChargeByFlag] int NOT NULL DEFAULT 0,
+    [SingleUnitChargeFlag] int NOT NULL DEFAULT 0,
+    [EffectPeriodicSupportFlag] int NOT NULL DEFAULT 0,
+    [ChargeHrs] float NOT NULL DEFAULT 0,
+    [ChargeRate] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargeSub] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargeGST] decimal(18,6) NOT NULL DEFAULT 0,
+    [ChargeAmt] decimal(18,6) NOT NULL DEFAULT 0,
+    [SupportIncAmount] decimal(18,6) NOT NULL DEFAULT 0,
+    [InvoiceID] bigint NOT NULL DEFAULT 0,
+    [InvoiceTotal] decimal(18,6) NOT NULL DEFAULT 0,
+    [InvoiceDate] datetime NULL,
+    [InvoiceDesc] nvarchar(255) NULL,
+    [ExternalSysLink] nvarchar(255) NULL,
+    [ExternalSysEmailLink] nvarchar(255) NULL,
+    [StatusNote] nvarchar(max) NULL,
+    [FollowupDate] datetime NULL,
+    [CreatedDateTime] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [CreatedByUserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdatedByUserID] bigint NOT NULL DEFAULT 0,
+    [NumRemindersSent] bigint NOT NULL DEFAULT 0,
+    [LastReminderSent] datetime NULL,
+    [EmailedToTRL] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SupportLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SupportNoteID] bigint NOT NULL DEFAULT 0,
+    [LineType] int NOT NULL DEFAULT 0,
+    [TypeID] bigint NOT NULL DEFAULT 0,
+    [TransactionDate] datetime NULL,
+    [LineDetail] nvarchar(max) NULL,
+    [Hours] float NOT NULL DEFAULT 0,
+    [Rate] float NOT NULL DEFAULT 0,
+    [Extension] float NOT NULL DEFAULT 0,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [SupportTask] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SupportNotesID] bigint NOT NULL DEFAULT 0,
+    [Detail] nvarchar(max) NULL,
+    [CodeID] bigint NOT NULL DEFAULT 0,
+    [ProgressionID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [AssignedTo] bigint NOT NULL DEFAULT 0,
+    [EnteredBy] bigint NOT NULL DEFAULT 0,
+    [UpdatedBy] bigint NOT NULL DEFAULT 0,
+    [FollowUpDate] datetime NULL,
+    [CompletionDate] datetime NULL,
+    [CompletionDate_Estimation] datetime NULL,
+    [EnteredDate] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [NumRemindersSent] bigint NOT NULL DEFAULT 0,
+    [LastReminderSent] datetime NULL
+)
+GO
+
+CREATE TABLE [SupportActivityHistory] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SupportNoteID] bigint NOT NULL DEFAULT 0,
+    [StartDate] datetime NULL,
+    [EndDate] datetime NULL,
+    [StatusChangedByID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SupportFollowUpHistory] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SupportNoteID] bigint NOT NULL DEFAULT 0,
+    [FollowUpDate] datetime NULL,
+    [FollowUpAllocateToID] bigint NOT NULL DEFAULT 0,
+    [FollowUpPriorityID] bigint NOT NULL DEFAULT 0,
+    [FollowUpStatusID] bigint NOT NULL DEFAULT 0,
+    [FollowUpEnteredByID] bigint NOT NULL DEFAULT 0,
+    [FollowUpDescription] nvarchar(max) NULL,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [SupportStatusHistory] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SupportNoteID] bigint NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [StatusChangedDate] datetime NULL,
+    [StatusChangedByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [SupportIncidentDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SupportNotesID] bigint NOT NULL DEFAULT 0,
+    [IssueRelatedToEnum] int NOT NULL DEFAULT 0,
+    [ProductCode] nvarchar(255) NULL,
+    [ProductDesc] nvarchar(255) NULL,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [BatchSerial] nvarchar(255) NULL,
+    [BatchSerialID] bigint NOT NULL DEFAULT 0,
+    [UseByDate] datetime NULL,
+    [MFGDate] datetime NULL,
+    [TimeReceived] datetime NULL,
+    [Notes] nvarchar(max) NULL,
+    [IncidentNumber] nvarchar(255) NULL,
+    [ProgressionStatusID] bigint NOT NULL DEFAULT 0,
+    [DetailHistory] nvarchar(max) NULL,
+    [SupplierID] bigint NOT NULL DEFAULT 0,
+    [IssueTypeID] bigint NOT NULL DEFAULT 0,
+    [Comp_ProductCode] nvarchar(255) NULL,
+    [Comp_ProductDesc] nvarchar(255) NULL,
+    [Comp_ProductID] bigint NOT NULL DEFAULT 0,
+    [Comp_BatchSerial] nvarchar(255) NULL,
+    [Comp_BatchSerialID] bigint NOT NULL DEFAULT 0,
+    [Comp_UseByDate] datetime NULL,
+    [Comp_MFGDate] datetime NULL,
+    [ClassID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [Document_Support_Note] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SupportNoteID] bigint NOT NULL DEFAULT 0,
+    [DocumentPath] nvarchar(255) NULL,
+    [DocumentName] nvarchar(255) NULL,
+    [CreateByID] bigint NOT NULL DEFAULT 0,
+    [CreateDate] datetime NULL
+)
+GO
+
+CREATE TABLE [CRM_Prospect] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProspectNo] nvarchar(50) NULL,
+    [ProspectName] nvarchar(255) NULL,
+    [PostalAddressID] bigint NOT NULL DEFAULT 0,
+    [PostalContactPerson] nvarchar(255) NULL
+)
+GO
+
+-- Point of sale: tills and their floats, screens, groups and their controls, terminals, employee
+-- groups, activity log, loyalty customers (clsPOS*, clsTill*, clsLoyaltyCustomer*).
+CREATE TABLE [Till] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(max) NULL,
+    [BankAccountID] bigint NOT NULL DEFAULT 0,
+    [PrinterID] bigint NOT NULL DEFAULT 0,
+    [CashDrawerID] bigint NOT NULL DEFAULT 0,
+    [CashBalance] float NOT NULL DEFAULT 0,
+    [CutPaperID] bigint NOT NULL DEFAULT 0,
+    [UserID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [LastUpdated] datetime NULL,
+    [Created] datetime NULL,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [PettyCashBankAccountID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TillRegisterFloat] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TillRegisterID] bigint NOT NULL DEFAULT 0,
+    [DenominationID] bigint NOT NULL DEFAULT 0,
+    [PaymentMethodID] bigint NOT NULL DEFAULT 0,
+    [Quantity] bigint NOT NULL DEFAULT 0,
+    [IsClosingBalance] int NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [UpdatedBy] bigint NOT NULL DEFAULT 0,
+    [ApprovedBy] bigint NOT NULL DEFAULT 0,
+    [Amount] decimal(18,6) NOT NULL DEFAULT 0,
+    [Reference] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [POSScreen] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AdditionalLogging] bit NOT NULL DEFAULT 0,
+    [LaybyWithheldPercentage] decimal(18,6) NOT NULL DEFAULT 0,
+    [Description] nvarchar(max) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [Barcode] nvarchar(255) NULL,
+    [ScreenName] nvarchar(255) NULL,
+    [Name] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [POSGroup] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Name] nvarchar(255) NULL,
+    [Description] nvarchar(max) NULL,
+    [PreviousGroupName] nvarchar(255) NULL,
+    [POSScreenID] bigint NOT NULL DEFAULT 0,
+    [DisplayName] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [POSGroupScreen] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [POSScreenID] bigint NOT NULL DEFAULT 0,
+    [POSGroupID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [POSFunction] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [POSGroupID] bigint NOT NULL DEFAULT 0,
+    [Name] nvarchar(255) NULL,
+    [Description] nvarchar(max) NULL,
+    [ShortcutKey] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [POSClickFunction] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [State] int NOT NULL DEFAULT 0,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [ReferenceTypeID] bigint NOT NULL DEFAULT 0,
+    [ClickFunction] nvarchar(255) NULL,
+    [Sequence] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [ApplyToObject] nvarchar(255) NULL,
+    [FullDescription] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [POSAttribute] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [Changed] bit NOT NULL DEFAULT 0,
+    [AttributeName] nvarchar(255) NULL,
+    [AttributeValue] nvarchar(255) NULL,
+    [LastUpdated] datetime NULL,
+    [ReferenceTypeID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [POSGrid] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SQLStatementName] nvarchar(max) NULL,
+    [POSGroupID] bigint NOT NULL DEFAULT 0,
+    [Name] nvarchar(255) NULL,
+    [Description] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [POSImage] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [POSGroupID] bigint NOT NULL DEFAULT 0,
+    [Name] nvarchar(255) NULL,
+    [Description] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [POSLabel] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [POSGroupID] bigint NOT NULL DEFAULT 0,
+    [Name] nvarchar(255) NULL,
+    [Description] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [POSTextbox] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [POSGroupID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(max) NULL,
+    [Name] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [POSTreeList] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [POSGroupID] bigint NOT NULL DEFAULT 0,
+    [Name] nvarchar(255) NULL,
+    [Description] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [POSTerminalGroup] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Name] nvarchar(255) NULL,
+    [Description] nvarchar(max) NULL,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [POSTerminalGroupMachine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [POSScreenGroupID] bigint NOT NULL DEFAULT 0,
+    [MachineName] nvarchar(255) NULL,
+    [FriendlyName] nvarchar(255) NULL,
+    [TillID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [POSTerminalGroupID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [POSTerminalGroupScreen] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [POSScreenGroupID] bigint NOT NULL DEFAULT 0,
+    [POSScreenGroupName] nvarchar(255) NULL,
+    [POSScreenID] bigint NOT NULL DEFAULT 0,
+    [ScreenName] nvarchar(255) NULL,
+    [POSTerminalGroupID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [POSEmployeeGroup] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Description] nvarchar(max) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [NotLoggedInGroup] int NOT NULL DEFAULT 0,
+    [Name] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [POSEmployeeGroupEmployee] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [POSEmployeeGroupID] bigint NOT NULL DEFAULT 0,
+    [EmployeeID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [POSEmployeeGroupFunction] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [POSEmployeeGroupID] bigint NOT NULL DEFAULT 0,
+    [ReferenceTypeID] bigint NOT NULL DEFAULT 0,
+    [ReferenceID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [POSActivityLog] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [EmployeeID] bigint NOT NULL DEFAULT 0,
+    [POSActivityID] int NOT NULL DEFAULT 0,
+    [TillRegisterID] bigint NOT NULL DEFAULT 0,
+    [ActivityTime] datetime NULL,
+    [SalesOrderID] bigint NOT NULL DEFAULT 0,
+    [ReferenceTypeID] bigint NOT NULL DEFAULT 0,
+    [ReferenceID] bigint NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [LoyaltyCustomer] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [AddressID] bigint NOT NULL DEFAULT 0,
+    [Code] nvarchar(255) NULL,
+    [FirstName] nvarchar(255) NULL,
+    [Surname] nvarchar(255) NULL,
+    [Points] bigint NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [PreferredStaffID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1,
+    [TaxExempt] int NOT NULL DEFAULT 0,
+    [Business] int NOT NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [UpdatedByID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [LoyaltyCustomerCard] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [LoyaltyCustomerID] bigint NOT NULL DEFAULT 0,
+    [Barcode] nvarchar(255) NULL,
+    [StatusID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+-- Other business classes whose names the area split does not catch: event scanning photos and
+-- their PDA queue, barcode scan files, quote lines, fleet fuel and tracking, trip plans and work
+-- diaries with their pre-trip questions, delivery cycles, DG matrix, address mappings; cycle counts,
+-- stocktakes, departments, kit products, forecast offsets; cost centres, standing journals and FCM
+-- registers.
+CREATE TABLE [EventScanningPhotos] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PDAUID] nvarchar(100) NULL,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [CNItemLineID] bigint NOT NULL DEFAULT 0,
+    [Barcode] nvarchar(255) NULL,
+    [ScanActionID] int NOT NULL DEFAULT 0,
+    [FileName] nvarchar(255) NULL,
+    [Latitude] float NOT NULL DEFAULT 0,
+    [Longitude] float NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [PDA_EventScanningPhotoQueue] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PDAUID] nvarchar(100) NULL,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [CNItemLineID] bigint NOT NULL DEFAULT 0,
+    [Barcode] nvarchar(255) NULL,
+    [ScanActionID] int NOT NULL DEFAULT 0,
+    [FileName] nvarchar(255) NULL,
+    [FileContent] varbinary(max) NULL,
+    [Latitude] float NOT NULL DEFAULT 0,
+    [Longitude] float NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_CNBarcodeScanFile] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [FileName] nvarchar(255) NULL,
+    [LocationRefTypeID] bigint NOT NULL DEFAULT 0,
+    [LocationRefID] bigint NOT NULL DEFAULT 0,
+    [DateCreated] datetime NULL
+)
+GO
+
+CREATE TABLE [TMS_CNBarcodeScanFileLines] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CNBarcodeScanFileID] bigint NOT NULL DEFAULT 0,
+    [TrackingID] bigint NOT NULL DEFAULT 0,
+    [Barcode] nvarchar(255) NULL,
+    [CNItemDetailID] bigint NOT NULL DEFAULT 0,
+    [Scanned] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_CNQuoteLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [LineNumber] int NOT NULL DEFAULT 0,
+    [Reference] nvarchar(255) NULL,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(255) NULL,
+    [CommodityID] bigint NOT NULL DEFAULT 0,
+    [Items] float NOT NULL DEFAULT 0,
+    [Pallets] float NOT NULL DEFAULT 0,
+    [PalletTypeID] bigint NOT NULL DEFAULT 0,
+    [PalletSpaces] float NOT NULL DEFAULT 0,
+    [Weight] float NOT NULL DEFAULT 0,
+    [Width] float NOT NULL DEFAULT 0,
+    [Length] float NOT NULL DEFAULT 0,
+    [Height] float NOT NULL DEFAULT 0,
+    [Cubic] float NOT NULL DEFAULT 0,
+    [StartAmount] float NOT NULL DEFAULT 0,
+    [EndAmount] float NOT NULL DEFAULT 0,
+    [NetAmount] float NOT NULL DEFAULT 0,
+    [Density] float NOT NULL DEFAULT 0,
+    [ChargeQuantity] float NOT NULL DEFAULT 0,
+    [ChargingMethodID] bigint NOT NULL DEFAULT 0,
+    [ChargeRate] float NOT NULL DEFAULT 0,
+    [ChargeFixedAmt] float NOT NULL DEFAULT 0,
+    [MinChargeAmt] float NOT NULL DEFAULT 0,
+    [TaxID] bigint NOT NULL DEFAULT 0,
+    [LineTax] float NOT NULL DEFAULT 0,
+    [LineTotal] float NOT NULL DEFAULT 0,
+    [Comment] nvarchar(255) NULL,
+    [QtItems] float NOT NULL DEFAULT 0,
+    [QtPallets] float NOT NULL DEFAULT 0,
+    [QtPalletTypeID] bigint NOT NULL DEFAULT 0,
+    [QtPalletSpaces] float NOT NULL DEFAULT 0,
+    [QtWeight] float NOT NULL DEFAULT 0,
+    [QtWidth] float NOT NULL DEFAULT 0,
+    [QtLength] float NOT NULL DEFAULT 0,
+    [QtHeight] float NOT NULL DEFAULT 0,
+    [QtCubic] float NOT NULL DEFAULT 0,
+    [QtDensity] float NOT NULL DEFAULT 0,
+    [FreightTypeID] bigint NOT NULL DEFAULT 0,
+    [DGFreightFlag] int NOT NULL DEFAULT 0,
+    [DGClassID] bigint NOT NULL DEFAULT 0,
+    [DGSubClassID] bigint NOT NULL DEFAULT 0,
+    [DGUNIDNumber] nvarchar(255) NULL,
+    [DGShippingDesc] nvarchar(255) NULL,
+    [DGPackGroupID] bigint NOT NULL DEFAULT 0,
+    [DGPackTypeDesc] nvarchar(255) NULL,
+    [DGNumberOfPacks] int NOT NULL DEFAULT 0,
+    [DGQty] float NOT NULL DEFAULT 0,
+    [DG_UOMID] bigint NOT NULL DEFAULT 0,
+    [DGWeightValue] float NOT NULL DEFAULT 0,
+    [DGWeightType] int NOT NULL DEFAULT 0,
+    [CommodityDetailDesc] nvarchar(255) NULL,
+    [CalcDescription] nvarchar(255) NULL,
+    [PricedOK] int NOT NULL DEFAULT 0,
+    [CubicWeight] float NOT NULL DEFAULT 0,
+    [ManualPrice] float NOT NULL DEFAULT 0,
+    [UseManualPrice] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_FuelTransaction] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TypeID] bigint NOT NULL DEFAULT 0,
+    [TransNumber] nvarchar(255) NULL,
+    [TransDate] datetime NULL,
+    [PaymentTypeID] bigint NOT NULL DEFAULT 0,
+    [AccountCardID] bigint NOT NULL DEFAULT 0,
+    [LocationID] bigint NOT NULL DEFAULT 0,
+    [LocationDesc] nvarchar(255) NULL,
+    [DepotID] bigint NOT NULL DEFAULT 0,
+    [DriverID] bigint NOT NULL DEFAULT 0,
+    [FleetID] bigint NOT NULL DEFAULT 0,
+    [ManifestJobType] int NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [IndicatedOdomKms] int NOT NULL DEFAULT 0,
+    [ActualOdomKms] int NOT NULL DEFAULT 0,
+    [DistanceTravelled] int NOT NULL DEFAULT 0,
+    [FuelTypeID] bigint NOT NULL DEFAULT 0,
+    [Litres] float NOT NULL DEFAULT 0,
+    [Price] float NOT NULL DEFAULT 0,
+    [Discount] float NOT NULL DEFAULT 0,
+    [Rebate] float NOT NULL DEFAULT 0,
+    [TransFee] float NOT NULL DEFAULT 0,
+    [TotalPrice] float NOT NULL DEFAULT 0,
+    [RefNumber] nvarchar(255) NULL,
+    [Validated] int NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [Comment] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [TMS_FleetTracking] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [FleetID] bigint NOT NULL DEFAULT 0,
+    [DepotID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [ArrivedDate] datetime NULL,
+    [SenderReceiverID] bigint NOT NULL DEFAULT 0,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [TransportPackageID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_TripPlan] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TripPlanNo] nvarchar(255) NULL,
+    [FromManifestID] bigint NOT NULL DEFAULT 0,
+    [ToManifestID] bigint NOT NULL DEFAULT 0,
+    [FromDepotID] bigint NOT NULL DEFAULT 0,
+    [ToDepotID] bigint NOT NULL DEFAULT 0,
+    [FleetID] bigint NOT NULL DEFAULT 0,
+    [DriverID] bigint NOT NULL DEFAULT 0,
+    [CasualName] nvarchar(255) NULL,
+    [CasualApprovedFlag] int NOT NULL DEFAULT 0,
+    [RouteCodeID] bigint NOT NULL DEFAULT 0,
+    [TotalKM] bigint NOT NULL DEFAULT 0,
+    [EstDrivingTime] float NOT NULL DEFAULT 0,
+    [EstOtherTime] float NOT NULL DEFAULT 0,
+    [EstTotalTripTime] float NOT NULL DEFAULT 0,
+    [UseBFMFlag] int NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [TimeZoneID] bigint NOT NULL DEFAULT 0,
+    [EstStartDateTime] datetime NULL,
+    [EstFinishDateTime] datetime NULL,
+    [PrintedFlag] int NOT NULL DEFAULT 0,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [QuestionSetID] bigint NOT NULL DEFAULT 0,
+    [PlanBreachFlag] int NOT NULL DEFAULT 0,
+    [PlanCompBreachFlag] int NOT NULL DEFAULT 0,
+    [ActualBreachFlag] int NOT NULL DEFAULT 0,
+    [ActualCompBreachFlag] int NOT NULL DEFAULT 0,
+    [FleetSleeperFlag] int NOT NULL DEFAULT 0,
+    [MedLicenceOverrideFlag] int NOT NULL DEFAULT 0,
+    [OverrideUserID] bigint NOT NULL DEFAULT 0,
+    [FleetRego] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [TMS_TripPlanEstLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [LineTime] datetime NULL,
+    [BreakTypeID] bigint NOT NULL DEFAULT 0,
+    [BreakLength] float NOT NULL DEFAULT 0,
+    [CompliesFlag] int NOT NULL DEFAULT 0,
+    [CompCompliesFlag] int NOT NULL DEFAULT 0,
+    [Location] nvarchar(255) NULL,
+    [ReasonID] bigint NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [TripPlanID] bigint NOT NULL DEFAULT 0,
+    [RuleID] bigint NOT NULL DEFAULT 0,
+    [BreachTime] datetime NULL
+)
+GO
+
+CREATE TABLE [TMS_TripPlanActLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TripPlanID] bigint NOT NULL DEFAULT 0,
+    [LineTime] datetime NULL,
+    [BreakTypeID] bigint NOT NULL DEFAULT 0,
+    [BreakLength] float NOT NULL DEFAULT 0,
+    [Odometer] int NOT NULL DEFAULT 0,
+    [Location] nvarchar(255) NULL,
+    [CompliesFlag] int NOT NULL DEFAULT 0,
+    [CompCompliesFlag] int NOT NULL DEFAULT 0,
+    [ReasonID] bigint NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [RuleID] bigint NOT NULL DEFAULT 0,
+    [BreachTime] datetime NULL,
+    [PreTripAnswerID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_ManualTripPlan] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [TripPlanNo] nvarchar(255) NULL,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [RouteCodeID] bigint NOT NULL DEFAULT 0,
+    [FromDepotID] bigint NOT NULL DEFAULT 0,
+    [ToDepotID] bigint NOT NULL DEFAULT 0,
+    [FleetID] bigint NOT NULL DEFAULT 0,
+    [DriverID] bigint NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [TotalKm] decimal(18,6) NOT NULL DEFAULT 0,
+    [EstimatedDrivingTime] decimal(18,6) NOT NULL DEFAULT 0,
+    [EstimatedOtherTime] decimal(18,6) NOT NULL DEFAULT 0,
+    [EstimatedTotalTripTime] decimal(18,6) NOT NULL DEFAULT 0,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [TimeZoneID] bigint NOT NULL DEFAULT 0,
+    [EstimatedStartDateTime] datetime NULL,
+    [EstimatedFinishDateTime] datetime NULL,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [LastUpdatedByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL
+)
+GO
+
+CREATE TABLE [TMS_ManualTripPlanLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ManualTripPlanID] bigint NOT NULL DEFAULT 0,
+    [ActivityID] bigint NOT NULL DEFAULT 0,
+    [LocationStart] nvarchar(255) NULL,
+    [LocationEnd] nvarchar(255) NULL,
+    [Km] decimal(18,6) NOT NULL DEFAULT 0,
+    [TravelTime] decimal(18,6) NOT NULL DEFAULT 0,
+    [ActivityTime] decimal(18,6) NOT NULL DEFAULT 0,
+    [StartTime] datetime NULL,
+    [ArriveTime] datetime NULL,
+    [EndTime] datetime NULL,
+    [Notes] nvarchar(max) NULL,
+    [ConsignmentID] bigint NOT NULL DEFAULT 0,
+    [Position] bigint NOT NULL DEFAULT 0,
+    [TotalItems] bigint NOT NULL DEFAULT 0,
+    [DebtorName] nvarchar(255) NULL,
+    [CommodityCode] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [TMS_WorkDiaryLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [WorkDiaryID] bigint NOT NULL DEFAULT 0,
+    [LineTime] datetime NULL,
+    [Odometer] int NOT NULL DEFAULT 0,
+    [FleetID] bigint NOT NULL DEFAULT 0,
+    [TripPlanID] bigint NOT NULL DEFAULT 0,
+    [ManifestID] bigint NOT NULL DEFAULT 0,
+    [Location] nvarchar(255) NULL,
+    [WorkingFlag] int NOT NULL DEFAULT 0,
+    [BreachFlag] int NOT NULL DEFAULT 0,
+    [CompBreachFlag] int NOT NULL DEFAULT 0,
+    [RuleID] bigint NOT NULL DEFAULT 0,
+    [ReasonID] bigint NOT NULL DEFAULT 0,
+    [PreTripAnswerID] bigint NOT NULL DEFAULT 0,
+    [RegistrationNo] nvarchar(255) NULL,
+    [NonCompReasonID] bigint NOT NULL DEFAULT 0,
+    [GPSWorkingFlag] int NOT NULL DEFAULT 0,
+    [GPSOdometer] int NOT NULL DEFAULT 0,
+    [GPSLocation] nvarchar(255) NULL,
+    [ManualEditFlag] int NOT NULL DEFAULT 0,
+    [GPSLineStartTime] datetime NULL,
+    [GPSLineEndTime] datetime NULL,
+    [GPSLineType] int NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL
+)
+GO
+
+CREATE TABLE [TMS_Question] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Question] nvarchar(255) NULL,
+    [ExpectedAnswer] nvarchar(255) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [IncorrectPrompt] nvarchar(255) NULL,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [LastUpdatedByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [AnswerRequiredFlag] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_QuestionSet] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(max) NULL,
+    [Active] int NOT NULL DEFAULT 1,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [LastUpdatedByID] bigint NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [QuestionSetID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_QuestionSetLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [QuestionSetID] bigint NOT NULL DEFAULT 0,
+    [LineNo] int NOT NULL DEFAULT 0,
+    [QuestionID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_PreTripAnswer] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [AnswerTime] datetime NULL,
+    [VehicleTypeID] bigint NOT NULL DEFAULT 0,
+    [QuestionSetID] bigint NOT NULL DEFAULT 0,
+    [SignatureImage] varbinary(max) NULL
+)
+GO
+
+CREATE TABLE [TMS_PreTripAnswerLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [LineNo] int NOT NULL DEFAULT 0,
+    [QuestionID] bigint NOT NULL DEFAULT 0,
+    [AnswerValue] int NOT NULL DEFAULT 0,
+    [GPSAnswerValue] int NOT NULL DEFAULT 0,
+    [PreTripAnswerID] bigint NOT NULL DEFAULT 0,
+    [ManualEditFlag] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_DelivCycleSetup] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StartDate] datetime NULL,
+    [NumCycleWeeks] int NOT NULL DEFAULT 0,
+    [Monday_Valid] int NOT NULL DEFAULT 0,
+    [Tuesday_Valid] int NOT NULL DEFAULT 0,
+    [Wednesday_Valid] int NOT NULL DEFAULT 0,
+    [Thursday_Valid] int NOT NULL DEFAULT 0,
+    [Friday_valid] int NOT NULL DEFAULT 0,
+    [Saturday_valid] int NOT NULL DEFAULT 0,
+    [Sunday_valid] int NOT NULL DEFAULT 0,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_DGMatrix] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DGUNIDNumber1] nvarchar(255) NULL,
+    [DGUNIDNumber2] nvarchar(255) NULL,
+    [DGClassID1] bigint NOT NULL DEFAULT 0,
+    [DGClassID2] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [TMS_SenderReceiverMapping] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SenderReceiverID] bigint NOT NULL DEFAULT 0,
+    [AddressCode] nvarchar(255) NULL,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [EnteredDate] datetime NULL,
+    [Description] nvarchar(max) NULL,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [WMS_CycleCountSetup] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [UngradedOnlyFlag] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_CycleCountDays] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [PrincipalID] bigint NOT NULL DEFAULT 0,
+    [MondayFlag] int NOT NULL DEFAULT 0,
+    [TuesdayFlag] int NOT NULL DEFAULT 0,
+    [WednesdayFlag] int NOT NULL DEFAULT 0,
+    [ThursdayFlag] int NOT NULL DEFAULT 0,
+    [FridayFlag] int NOT NULL DEFAULT 0,
+    [SaturdayFlag] int NOT NULL DEFAULT 0,
+    [SundayFlag] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_CycleCountCategory] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [MinCounts] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_CycleCountHeader] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [CountDate] datetime NULL,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [PrincipalID] bigint NOT NULL DEFAULT 0,
+    [UngradedOnlyFlag] int NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [WMS_CycleCountLine] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PrincipalID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [CycleCountID] bigint NOT NULL DEFAULT 0,
+    [CycleCountHeaderID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [Stocktake] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [ProductGroupID] bigint NOT NULL DEFAULT 0,
+    [AreaID] bigint NOT NULL DEFAULT 0,
+    [BinLocationID_From] bigint NOT NULL DEFAULT 0,
+    [BinLocationID_To] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [PrincipalID] bigint NOT NULL DEFAULT 0,
+    [ReportGroupID] bigint NOT NULL DEFAULT 0,
+    [StocktakeStatusID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(max) NULL,
+    [Printed] int NOT NULL DEFAULT 0,
+    [CreatedBy] bigint NOT NULL DEFAULT 0,
+    [SnapshotNo] nvarchar(255) NULL,
+    [LastUpdated] datetime NULL,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [CustomerID] bigint NOT NULL DEFAULT 0,
+    [OnlyOwnStock] int NOT NULL DEFAULT 0,
+    [NoTransUntilDate] datetime NULL,
+    [EndOfMonthFlag] int NOT NULL DEFAULT 0,
+    [ExcludeAlreadyCounted] int NOT NULL DEFAULT 0,
+    [AisleFrom] int NOT NULL DEFAULT 0,
+    [AisleTo] int NOT NULL DEFAULT 0,
+    [ExcludeFinishedStock] int NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [CycleCountID] bigint NOT NULL DEFAULT 0,
+    [GradedStockCountEnum] int NOT NULL DEFAULT 0,
+    [IsFullWarehouseStocktake] int NOT NULL DEFAULT 0,
+    [IsFullWarehouseByPrincipal] int NOT NULL DEFAULT 0,
+    [GradeID] bigint NOT NULL DEFAULT 0,
+    [ZeroStockFlag] int NOT NULL DEFAULT 0,
+    [ZeroStockSinceDate] datetime NULL,
+    [AccessRatingID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [StocktakeCycleCountSummary] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [StocktakeID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [PrincipalID] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [WMS_Department] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(255) NULL,
+    [Description] nvarchar(max) NULL,
+    [ParentDepartmentID] bigint NOT NULL DEFAULT 0,
+    [CanContainProductFlag] int NOT NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [LastUpdated] datetime NULL,
+    [EnteredByID] bigint NOT NULL DEFAULT 0,
+    [LastUserID] bigint NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [ProdKitProd] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [KitProductID] bigint NOT NULL DEFAULT 0,
+    [KitQuantity] float NOT NULL DEFAULT 0,
+    [Sequence] nvarchar(255) NULL,
+    [KitProductGroupID] bigint NOT NULL DEFAULT 0,
+    [ShowOnReceipt] int NOT NULL DEFAULT 0,
+    [ExcludeFromSalesStats] int NOT NULL DEFAULT 0,
+    [Mandatory] int NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [SalesForecastOffset] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [PeriodID] bigint NOT NULL DEFAULT 0,
+    [ProductID] bigint NOT NULL DEFAULT 0,
+    [WarehouseID] bigint NOT NULL DEFAULT 0,
+    [ForecastOffsetQty] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FMS_GL_CostCentre] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Code] nvarchar(50) NULL,
+    [Description] nvarchar(255) NULL,
+    [RequiresApproval] int NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1
+)
+GO
+
+CREATE TABLE [FMS_GL_CostCentre_ML] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [GL_CostCentreID] bigint NOT NULL DEFAULT 0,
+    [LanguageID] bigint NOT NULL DEFAULT 0,
+    [Code] nvarchar(50) NULL,
+    [Description] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [FMS_StandingJNLHeader] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Active] int NOT NULL DEFAULT 1,
+    [Amount] float NOT NULL DEFAULT 0,
+    [CreatedByID] bigint NOT NULL DEFAULT 0,
+    [DateCreated] datetime NULL,
+    [JournalDescription] nvarchar(max) NULL,
+    [JournalTypeID] bigint NOT NULL DEFAULT 0,
+    [LastUpDated] datetime NULL,
+    [LastUsedDate] datetime NULL,
+    [StandingJNLCode] nvarchar(255) NULL,
+    [UpdatedByID] bigint NOT NULL DEFAULT 0,
+    [JournalDate] datetime NULL,
+    [PostedDate] datetime NULL
+)
+GO
+
+CREATE TABLE [FMS_StandingJNLDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Amount] float NOT NULL DEFAULT 0,
+    [CurrencyID] bigint NOT NULL DEFAULT 0,
+    [Description] nvarchar(max) NULL,
+    [ExchangeRate] decimal(18,6) NOT NULL DEFAULT 0,
+    [GL_AccountID] bigint NOT NULL DEFAULT 0,
+    [GL_LocationID] bigint NOT NULL DEFAULT 0,
+    [JournalHeaderID] bigint NOT NULL DEFAULT 0,
+    [JournalLineNo] bigint NOT NULL DEFAULT 0
+)
+GO
+
+CREATE TABLE [FCMRegisterHeader] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [DebtorID] bigint NOT NULL DEFAULT 0,
+    [RegisterNo] nvarchar(255) NULL,
+    [DateFrom] datetime NULL,
+    [DateTo] datetime NULL,
+    [TotalAmount] float NOT NULL DEFAULT 0,
+    [Notes] nvarchar(max) NULL,
+    [CreatedBy] bigint NOT NULL DEFAULT 0,
+    [CreatedDate] datetime NULL,
+    [StatusID] bigint NOT NULL DEFAULT 0,
+    [FCM_FILE] nvarchar(255) NULL,
+    [FCM_Filename] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [FCMRegisterDetail] (
+    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [FCMRegisterHeaderID] bigint NOT NULL DEFAULT 0,
+    [InvoiceID] bigint NOT NULL DEFAULT 0
+)
+GO
 
 -- Document templates: letters e-mailed to a debtor (clsDocumentTemplate, clsEmail_DocumentTemplate)
 CREATE TABLE [DocumentTemplate] (
@@ -4896,3 +11912,436 @@ CREATE TABLE [EventFieldSetup] (
 )
 GO
 
+
+-- ================================================================ The database's own procedures and functions
+-- Each written from what its callers in the code do with it; plain statements over the parameters.
+
+-- The start of the shift a moment falls in (the shift's start time on the moment's day, or the day
+-- before for a shift that runs over midnight and a moment before its start time); no row for an
+-- unknown shift. ShiftReportingDate and ShiftStartDateOnly are that start's date.
+CREATE FUNCTION [dbo].[GetCompletionShiftDetails] (@CompletionDate datetime, @ShiftID bigint)
+RETURNS TABLE
+AS
+RETURN (
+    SELECT [ShiftStartDateTime], CAST(CAST([ShiftStartDateTime] AS DATE) AS DATETIME) AS [ShiftReportingDate], CAST(CAST([ShiftStartDateTime] AS DATE) AS DATETIME) AS [ShiftStartDateOnly]
+    FROM (SELECT DATEADD(minute, DATEPART(hour, [StartTime]) * 60 + DATEPART(minute, [StartTime]),
+                         DATEADD(day, CASE WHEN [RunsOverMidnight] <> 0 AND DATEPART(hour, @CompletionDate) * 60 + DATEPART(minute, @CompletionDate) < DATEPART(hour, [StartTime]) * 60 + DATEPART(minute, [StartTime]) THEN -1 ELSE 0 END,
+                                 CAST(CAST(@CompletionDate AS DATE) AS DATETIME))) AS [ShiftStartDateTime]
+          FROM [Shift] WHERE [ID] = @ShiftID) AS [StartOfShift]
+)
+GO
+
+-- The effective date of a debtor's price in force on @SearchDate for the pricing code and its 12
+-- table IDs (as clsPricingEffectiveDate.GetPricingEffectiveDate finds it with every table searched).
+CREATE FUNCTION [dbo].[GetDebtorPricingHeader] (@PricingCodeID bigint, @PricingTableID_1 bigint, @PricingTableID_2 bigint, @PricingTableID_3 bigint, @PricingTableID_4 bigint,
+                                              @PricingTableID_5 bigint, @PricingTableID_6 bigint, @PricingTableID_7 bigint, @PricingTableID_8 bigint, @PricingTableID_9 bigint,
+                                              @PricingTableID_10 bigint, @PricingTableID_11 bigint, @PricingTableID_12 bigint, @SearchDate datetime)
+RETURNS TABLE
+AS
+RETURN (
+    SELECT TOP 1 [PED].* FROM [PricingHeader] AS [PH] INNER JOIN [PricingEffectiveDate] AS [PED] ON [PED].[PricingHeaderID] = [PH].[ID]
+    WHERE [PH].[PricingCodeID] = @PricingCodeID AND [PH].[PricingTableID_1] = @PricingTableID_1 AND [PH].[PricingTableID_2] = @PricingTableID_2
+      AND [PH].[PricingTableID_3] = @PricingTableID_3 AND [PH].[PricingTableID_4] = @PricingTableID_4 AND [PH].[PricingTableID_5] = @PricingTableID_5
+      AND [PH].[PricingTableID_6] = @PricingTableID_6 AND [PH].[PricingTableID_7] = @PricingTableID_7 AND [PH].[PricingTableID_8] = @PricingTableID_8
+      AND [PH].[PricingTableID_9] = @PricingTableID_9 AND [PH].[PricingTableID_10] = @PricingTableID_10 AND [PH].[PricingTableID_11] = @PricingTableID_11
+      AND [PH].[PricingTableID_12] = @PricingTableID_12
+      AND [PED].[EffectiveDate] <= @SearchDate AND ([PED].[EndDate] IS NULL OR [PED].[EndDate] > @SearchDate) AND [PED].[Active] = 1
+    ORDER BY [PED].[EffectiveDate] DESC, [PED].[ID] DESC
+)
+GO
+
+-- The master batch at the top of a batch card's master batch (itself when it has none above it).
+CREATE FUNCTION [dbo].[GetTopMostMasterBatch] (@BatchCardID bigint)
+RETURNS bigint
+AS
+BEGIN
+    RETURN ISNULL((SELECT CASE WHEN [MB].[TopMostMasterBatchID] > 0 THEN [MB].[TopMostMasterBatchID] ELSE [MB].[ID] END
+                   FROM [VALLATRO_BatchCard] AS [BC] INNER JOIN [VALLATRO_MasterBatch] AS [MB] ON [MB].[ID] = [BC].[MasterBatchID] WHERE [BC].[ID] = @BatchCardID), 0)
+END
+GO
+
+-- The depot a route starts from (@ToDepot 0) or ends at (@ToDepot 1): its first or last depot line.
+CREATE FUNCTION [dbo].[GetRouteCodeDepotID] (@RouteHeaderID bigint, @ToDepot int)
+RETURNS bigint
+AS
+BEGIN
+    RETURN ISNULL((SELECT TOP 1 [ReferenceID] FROM [RouteLines] WHERE [RouteHeaderID] = @RouteHeaderID AND [RefType] = 3
+                   ORDER BY CASE WHEN @ToDepot = 1 THEN -[Sequence] ELSE [Sequence] END, CASE WHEN @ToDepot = 1 THEN -[ID] ELSE [ID] END), 0)
+END
+GO
+
+-- The fleet numbers and the registrations of a manifest's vehicle and of the fleet linked to it, comma-separated.
+CREATE FUNCTION [dbo].[ConcatManifestFleet] (@ManifestID bigint)
+RETURNS nvarchar(max)
+AS
+BEGIN
+    RETURN ISNULL((SELECT STRING_AGG([F].[FleetNo], ', ') FROM [Fleet] AS [F]
+                   WHERE [F].[ID] IN (SELECT [FleetID] FROM [TMS_Manifest] WHERE [ID] = @ManifestID UNION SELECT [FleetID] FROM [TMS_ManifestFleet] WHERE [ManifestID] = @ManifestID)), '')
+END
+GO
+
+CREATE FUNCTION [dbo].[ConcatManifestRego] (@ManifestID bigint)
+RETURNS nvarchar(max)
+AS
+BEGIN
+    RETURN ISNULL((SELECT STRING_AGG([F].[RegistrationNo], ', ') FROM [Fleet] AS [F]
+                   WHERE [F].[ID] IN (SELECT [FleetID] FROM [TMS_Manifest] WHERE [ID] = @ManifestID UNION SELECT [FleetID] FROM [TMS_ManifestFleet] WHERE [ManifestID] = @ManifestID)), '')
+END
+GO
+
+-- The code and description of each client preference's value (DefaultID, a [Param] row), which
+-- the preference listing shows; a DefaultID that names no row leaves both empty (listed as invalid).
+CREATE PROCEDURE [dbo].[PopulateClientPrefDefaultDesc]
+AS
+UPDATE [ClientPreferences] SET [DefaultCode] = ISNULL((SELECT [Code] FROM [Param] WHERE [Param].[ID] = [ClientPreferences].[DefaultID]), ''),
+                               [DefaultDesc] = ISNULL((SELECT [Description] FROM [Param] WHERE [Param].[ID] = [ClientPreferences].[DefaultID]), '')
+GO
+
+-- An e-mail log's status from its lines' (EMAILLOGDETAIL_STATUS by EnumEmailLogDetailStatus, the
+-- header's EMAILLOG_STATUS by EnumEmailLogStatus): Fail when a line failed (3, 5, 10, 23);
+-- Incomplete when every line has a bad address (24); Complete when every line is done (sent 1,
+-- 2, completed 6, 21, cancelled 9, 22); In progress when some are; else Pending.
+CREATE PROCEDURE [dbo].[UpdateEmailLogHeaderStatus] @EmailLogHeaderID bigint
+AS
+UPDATE [EmailLogHeader] SET [LastUpdated] = GETDATE(), [StatusID] = ISNULL((SELECT TOP 1 [ID] FROM [Param] WHERE [Param] = 'EMAILLOG_STATUS' AND [NumField1] =
+    (SELECT CASE WHEN SUM(CASE WHEN [S].[NumField1] IN (3, 5, 10, 23) THEN 1 ELSE 0 END) > 0 THEN 4
+                 WHEN COUNT(*) > 0 AND SUM(CASE WHEN [S].[NumField1] = 24 THEN 1 ELSE 0 END) = COUNT(*) THEN 5
+                 WHEN COUNT(*) > 0 AND SUM(CASE WHEN [S].[NumField1] IN (1, 2, 6, 9, 21, 22) THEN 1 ELSE 0 END) = COUNT(*) THEN 3
+                 WHEN SUM(CASE WHEN [S].[NumField1] IN (1, 2, 6, 9, 21, 22) THEN 1 ELSE 0 END) > 0 THEN 2
+                 ELSE 1 END
+     FROM [EmailLogLines] AS [L] LEFT JOIN [Param] AS [S] ON [S].[ID] = [L].[StatusID] WHERE [L].[HeaderID] = @EmailLogHeaderID)), [StatusID])
+WHERE [ID] = @EmailLogHeaderID
+GO
+
+CREATE PROCEDURE [dbo].[UpdateEmailLogHeaderStatus_ByLineID] @EmailLogLineID bigint
+AS
+DECLARE @EmailLogHeaderID bigint
+SELECT @EmailLogHeaderID = [HeaderID] FROM [EmailLogLines] WHERE [ID] = @EmailLogLineID
+EXEC [dbo].[UpdateEmailLogHeaderStatus] @EmailLogHeaderID
+GO
+
+-- A sender/receiver made from a new debtor: its number, name, contact and delivery address.
+CREATE PROCEDURE [dbo].[CreateSendRecvFromDebtor] @DebtorID bigint
+AS
+INSERT INTO [SenderReceiver] ([Code], [Name], [ContactPerson], [AddressID], [DebtorID], [DebtorDefault], [Active], [DateCreated])
+SELECT [DebtorNo], [DebtorName], [OperationalContactPerson], [OperationalAddressID], [ID], 1, 1, GETDATE() FROM [Debtor] WHERE [ID] = @DebtorID
+GO
+
+-- The batch cards under a master batch, top cards first, each with its depth below them: one row
+-- of two comma-separated lists that line up by position (empty when there are none).
+CREATE PROCEDURE [dbo].[VALLATRO_MasterBatchGetSubBatches] @MasterBatchID bigint
+AS
+WITH [Cards] ([ID], [Depth]) AS (
+    SELECT [ID], 0 FROM [VALLATRO_BatchCard] WHERE [MasterBatchID] = @MasterBatchID AND [ParentBatchCardID] = 0
+    UNION ALL
+    SELECT [BC].[ID], [Cards].[Depth] + 1 FROM [VALLATRO_BatchCard] AS [BC] INNER JOIN [Cards] ON [BC].[ParentBatchCardID] = [Cards].[ID]
+)
+SELECT ISNULL(STRING_AGG(CAST([ID] AS nvarchar(20)), ','), '') AS [BatchCardIDs], ISNULL(STRING_AGG(CAST([Depth] AS nvarchar(20)), ','), '') AS [Depths] FROM [Cards]
+GO
+
+-- Each line of a stocktake that has counts takes their total as its count.
+CREATE PROCEDURE [dbo].[SummariseCountLines] @StocktakeID bigint
+AS
+UPDATE [StocktakeLine] SET [CountQty] = (SELECT SUM([CountQty]) FROM [StocktakeLineCount] WHERE [StocktakeLineCount].[StocktakeLineID] = [StocktakeLine].[ID])
+WHERE [StocktakeID] = @StocktakeID AND EXISTS (SELECT 1 FROM [StocktakeLineCount] WHERE [StocktakeLineCount].[StocktakeLineID] = [StocktakeLine].[ID])
+GO
+
+-- A consignment delivered: its manifest lines not yet delivered or completed become Delivered
+-- (TRACKING_STATUS 6), and the consignment itself (CONSIGN_OPER_STATUS 5).
+CREATE PROCEDURE [dbo].[DeliverConsignment] @ConsignmentID bigint
+AS
+UPDATE [TMS_ManifestLine] SET [LineStatusID] = (SELECT [ID] FROM [Param] WHERE [Param] = 'TRACKING_STATUS' AND [NumField1] = 6), [LastMovementDate] = GETDATE()
+WHERE [ConsignmentID] = @ConsignmentID AND [LineStatusID] NOT IN (SELECT [ID] FROM [Param] WHERE [Param] = 'TRACKING_STATUS' AND [NumField1] IN (6, 7))
+UPDATE [TMS_Consignment] SET [PhysicalStatusID] = (SELECT [ID] FROM [Param] WHERE [Param] = 'CONSIGN_OPER_STATUS' AND [NumField1] = 5), [LastUpdated] = GETDATE()
+WHERE [ID] = @ConsignmentID
+GO
+
+-- A stock order that a handheld receipt starts: principal, warehouse, reference, the user,
+-- customer reference and instructions; entered (STOCK_ORDER_STATUS and STOCK_ORDER_FIN_STATUS 1,
+-- as clsCustomerOrder's transfer stock order starts). The caller reads its ID as the
+-- connection's identity.
+CREATE PROCEDURE [dbo].[InsertStockOrder] @PrincipalID bigint, @WarehouseID bigint, @Reference nvarchar(255), @UserID bigint, @CustomerReference nvarchar(255), @Instructions nvarchar(max)
+AS
+INSERT INTO [StockOrder] ([PrincipalID], [WarehouseID], [Reference], [EnteredByID], [LastUserID], [CustomerReference], [Instructions], [OrderDate], [DateEntered], [LastUpdated],
+                          [StatusID], [FinancialStatusID])
+VALUES (@PrincipalID, @WarehouseID, ISNULL(@Reference, ''), @UserID, @UserID, ISNULL(@CustomerReference, ''), ISNULL(@Instructions, ''), GETDATE(), GETDATE(), GETDATE(),
+        ISNULL((SELECT [ID] FROM [Param] WHERE [Param] = 'STOCK_ORDER_STATUS' AND [NumField1] = 1), 0), ISNULL((SELECT [ID] FROM [Param] WHERE [Param] = 'STOCK_ORDER_FIN_STATUS' AND [NumField1] = 1), 0))
+GO
+
+-- The consignment photos handheld devices sent, in the order they came.
+CREATE PROCEDURE [dbo].[PDA_ConsignmentPhotos_GetPhotoQueue]
+AS
+SELECT * FROM [PDA_ConsignmentPhotoQueue] ORDER BY [ID]
+GO
+
+-- A manifest's lines numbered 1, 2, .. (OrderPosition) by delivery run, drop sequence and code of
+-- the receiver, consignment number and item number, as clsTMS_Manifest.ResequenceManifestConsignments orders them.
+CREATE PROCEDURE [dbo].[ReorderManifestLinesDG] @ManifestID bigint
+AS
+UPDATE [TMS_ManifestLine] SET [LastMovementDate] = GETDATE(), [OrderPosition] = (
+    SELECT [Position] FROM (
+        SELECT [ML].[ID], ROW_NUMBER() OVER (ORDER BY ISNULL([REC].[DeliveryRunID], 0), ISNULL([REC].[DropSequence], 0), ISNULL([REC].[Code], ''),
+                                                      ISNULL([CN].[Consignment_Number], ''), ISNULL([CNIL].[ItemNo], 0), [ML].[ID]) AS [Position]
+        FROM [TMS_ManifestLine] AS [ML]
+        LEFT JOIN [TMS_CNItemLine] AS [CNIL] ON [CNIL].[ID] = [ML].[CNItemLineID]
+        LEFT JOIN [TMS_ConsignmentLine] AS [CNL] ON [CNL].[ID] = [CNIL].[ConsignmentLineID]
+        LEFT JOIN [TMS_Consignment] AS [CN] ON [CN].[ID] = [CNL].[ConsignmentID]
+        LEFT JOIN [SenderReceiver] AS [REC] ON [REC].[ID] = [CN].[ReceiverID]
+        WHERE [ML].[ManifestID] = @ManifestID) AS [Sequence]
+    WHERE [Sequence].[ID] = [TMS_ManifestLine].[ID])
+WHERE [ManifestID] = @ManifestID
+GO
+
+-- A new price range [@StartDate, @EndDate) of a pricing header (no end date: open) against the
+-- header's ranges already there (each in force from EffectiveDate up to, not on, EndDate), as
+-- clsPricing's multiple-range save calls them in this order: a range spanning the new one is
+-- split, its part after the new range copied with its quantity breaks; ranges running into the
+-- new one end at its start, ranges running out of it start at its end; ranges inside it go.
+CREATE FUNCTION [dbo].[Pricing_MultiRanges_Exist] (@PricingHeaderID bigint, @StartDate datetime, @EndDate datetime)
+RETURNS bigint
+AS
+BEGIN
+    RETURN ISNULL((SELECT TOP 1 [ID] FROM [PricingEffectiveDate] WHERE [PricingHeaderID] = @PricingHeaderID
+                   AND (@EndDate IS NULL OR [EffectiveDate] < @EndDate) AND ([EndDate] IS NULL OR [EndDate] > @StartDate) ORDER BY [ID]), 0)
+END
+GO
+
+CREATE PROCEDURE [dbo].[Pricing_MultiRanges_Create2ndRecordFromExisting] @PricingHeaderID bigint, @StartDate datetime, @EndDate datetime
+AS
+DECLARE @SpanningID bigint
+DECLARE @SecondID bigint
+SELECT @SpanningID = [ID] FROM [PricingEffectiveDate] WHERE [PricingHeaderID] = @PricingHeaderID AND @EndDate IS NOT NULL
+    AND [EffectiveDate] < @StartDate AND ([EndDate] IS NULL OR [EndDate] > @EndDate)
+IF @SpanningID IS NOT NULL
+BEGIN
+    INSERT INTO [PricingEffectiveDate] ([PricingHeaderID], [EffectiveDate], [EndDate], [ReviewDate], [FixedValue], [MinimumValue], [Active], [Notes], [CreatedByID], [DateCreated],
+                                        [UpdatedByID], [DateUpdated], [SupplierID], [ClaimAmount], [MaximumQtyTypeEnum], [MaximumQty], [Comments])
+    SELECT [PricingHeaderID], @EndDate, [EndDate], [ReviewDate], [FixedValue], [MinimumValue], [Active], [Notes], [CreatedByID], GETDATE(),
+           [UpdatedByID], GETDATE(), [SupplierID], [ClaimAmount], [MaximumQtyTypeEnum], [MaximumQty], [Comments]
+    FROM [PricingEffectiveDate] WHERE [ID] = @SpanningID
+    SET @SecondID = SCOPE_IDENTITY()
+    INSERT INTO [PricingQuantityBreak] ([PricingEffectiveDateID], [QtyFrom], [QtyTo], [FixedValue], [ValuePerUnit])
+    SELECT @SecondID, [QtyFrom], [QtyTo], [FixedValue], [ValuePerUnit] FROM [PricingQuantityBreak] WHERE [PricingEffectiveDateID] = @SpanningID
+END
+GO
+
+CREATE PROCEDURE [dbo].[Pricing_MultiRanges_UpdateExistingStartAndEndDate] @PricingHeaderID bigint, @StartDate datetime, @EndDate datetime
+AS
+UPDATE [PricingEffectiveDate] SET [EndDate] = @StartDate, [DateUpdated] = GETDATE()
+WHERE [PricingHeaderID] = @PricingHeaderID AND [EffectiveDate] < @StartDate AND ([EndDate] IS NULL OR [EndDate] > @StartDate)
+UPDATE [PricingEffectiveDate] SET [EffectiveDate] = @EndDate, [DateUpdated] = GETDATE()
+WHERE [PricingHeaderID] = @PricingHeaderID AND @EndDate IS NOT NULL AND [EffectiveDate] >= @StartDate AND [EffectiveDate] < @EndDate AND ([EndDate] IS NULL OR [EndDate] > @EndDate)
+GO
+
+CREATE PROCEDURE [dbo].[Pricing_MultiRanges_DeleteOverlaping] @PricingHeaderID bigint, @StartDate datetime, @EndDate datetime
+AS
+DELETE FROM [PricingQuantityBreak] WHERE [PricingEffectiveDateID] IN (SELECT [ID] FROM [PricingEffectiveDate] WHERE [PricingHeaderID] = @PricingHeaderID
+    AND [EffectiveDate] >= @StartDate AND (@EndDate IS NULL OR ([EndDate] IS NOT NULL AND [EndDate] <= @EndDate)))
+DELETE FROM [PricingEffectiveDate] WHERE [PricingHeaderID] = @PricingHeaderID
+    AND [EffectiveDate] >= @StartDate AND (@EndDate IS NULL OR ([EndDate] IS NOT NULL AND [EndDate] <= @EndDate))
+GO
+
+-- The answers a handheld gave to the receipt questions of a stock order, in their order.
+CREATE PROCEDURE [dbo].[GetServerStockOrderAnswers] @StockOrderID bigint
+AS
+SELECT * FROM [ServerStockOrderAnswer] WHERE [StockOrderID] = @StockOrderID ORDER BY [StockOrderLineID], [DisplayOrder], [ID]
+GO
+
+-- ---------------------------------------------------------------- A customer order picked on a handheld (the server's queue, clsServerQueue)
+-- The order's stock is committed per batch ([WMS_ProdWHBatch].[CommittedQty], the larger of its
+-- shipped and ordered stock quantity) and reserved per stock row ([WMS_ProdWHBatchBin].[ReservedQty],
+-- its shipped stock quantity): in each batch line's own row, or, once picked to the order's
+-- dispatch bin, in that bin's row of the same stock; as clsCustomerOrderBatchDetail's
+-- GetSQL_RollbackCommitmentsBatch / GetSQL_ReApplyCommitmentsBatch / GetSQL_RollbackReservations
+-- take them off and put them back. Quantities in stock units are the line's unit times its
+-- [ProdAltUOM].[ConversionQty].
+
+-- The order's commitments and reservations taken off, before its batch lines are saved again.
+CREATE PROCEDURE [dbo].[RollbackCustOrder] @CustomerOrderID bigint
+AS
+DECLARE @WasPicked int
+DECLARE @DispatchBinID bigint
+SELECT @WasPicked = ISNULL([WasPicked], 0) FROM [CustomerOrder] WHERE [ID] = @CustomerOrderID
+SELECT @DispatchBinID = ISNULL([DispatchBinID], 0) FROM [CustomerOrder] WHERE [ID] = @CustomerOrderID
+UPDATE [WMS_ProdWHBatch] SET [CommittedQty] = [CommittedQty] - [Lines].[SOHQuantity]
+FROM [WMS_ProdWHBatch] INNER JOIN (
+    SELECT SUM(CASE WHEN [D].[SOHQtyShipped] > [D].[SOHQtyOrdered] THEN [D].[SOHQtyShipped] ELSE [D].[SOHQtyOrdered] END) AS [SOHQuantity],
+           CASE WHEN [Batch].[ID] IS NOT NULL THEN [Batch].[ID] ELSE [D].[SerialBatchID] END AS [BatchID]
+    FROM [CustomerOrderBatchDetail] AS [D]
+    LEFT JOIN [WMS_ProdWHBatchBin] AS [Bin] ON [Bin].[ID] = [D].[ProdWHBatchBinID]
+    LEFT JOIN [WMS_ProdWHBatch] AS [Batch] ON [Batch].[ProductID] = [Bin].[ProductID] AND [Batch].[PrincipalID] = [Bin].[PrincipalID] AND [Batch].[WarehouseID] = [Bin].[WarehouseID]
+        AND [Batch].[Serial_Batch] = [Bin].[Serial_Batch] AND [Batch].[GradeID] = [Bin].[GradeID]
+        AND ([Batch].[UseByDate] = [Bin].[UseByDate] OR ([Batch].[UseByDate] IS NULL AND [Bin].[UseByDate] IS NULL))
+        AND ([Batch].[MfgDate] = [Bin].[MfgDate] OR ([Batch].[MfgDate] IS NULL AND [Bin].[MfgDate] IS NULL))
+    WHERE [D].[CustomerOrderID] = @CustomerOrderID
+    GROUP BY [D].[SerialBatchID], [Batch].[ID]) AS [Lines] ON [Lines].[BatchID] = [WMS_ProdWHBatch].[ID]
+IF @WasPicked = 1 AND @DispatchBinID > 0
+    UPDATE [WMS_ProdWHBatchBin] SET [ReservedQty] = [ReservedQty] - [Lines].[SOHQuantity]
+    FROM [WMS_ProdWHBatchBin] INNER JOIN (
+        SELECT SUM([D].[SOHQtyShipped]) AS [SOHQuantity], [Bin].[ProductID], [Bin].[Serial_Batch], [Bin].[GradeID], [Bin].[UseByDate], [Bin].[MfgDate], [Bin].[StockNotesID]
+        FROM [CustomerOrderBatchDetail] AS [D] INNER JOIN [WMS_ProdWHBatchBin] AS [Bin] ON [Bin].[ID] = [D].[ProdWHBatchBinID]
+        WHERE [D].[CustomerOrderID] = @CustomerOrderID
+        GROUP BY [Bin].[ProductID], [Bin].[Serial_Batch], [Bin].[GradeID], [Bin].[UseByDate], [Bin].[MfgDate], [Bin].[StockNotesID]) AS [Lines]
+    ON [Lines].[ProductID] = [WMS_ProdWHBatchBin].[ProductID] AND [Lines].[Serial_Batch] = [WMS_ProdWHBatchBin].[Serial_Batch] AND [Lines].[GradeID] = [WMS_ProdWHBatchBin].[GradeID]
+        AND ([Lines].[UseByDate] = [WMS_ProdWHBatchBin].[UseByDate] OR ([Lines].[UseByDate] IS NULL AND [WMS_ProdWHBatchBin].[UseByDate] IS NULL))
+        AND ([Lines].[MfgDate] = [WMS_ProdWHBatchBin].[MfgDate] OR ([Lines].[MfgDate] IS NULL AND [WMS_ProdWHBatchBin].[MfgDate] IS NULL))
+        AND [Lines].[StockNotesID] = [WMS_ProdWHBatchBin].[StockNotesID]
+    WHERE [WMS_ProdWHBatchBin].[BinLocationID] = @DispatchBinID AND [WMS_ProdWHBatchBin].[BinLocationID] <> -99
+ELSE
+    UPDATE [WMS_ProdWHBatchBin] SET [ReservedQty] = [ReservedQty] - [Lines].[SOHQuantity]
+    FROM [WMS_ProdWHBatchBin] INNER JOIN (
+        SELECT SUM([SOHQtyShipped]) AS [SOHQuantity], [ProdWHBatchBinID] FROM [CustomerOrderBatchDetail]
+        WHERE [CustomerOrderID] = @CustomerOrderID AND [ProdWHBatchBinID] > 0 GROUP BY [ProdWHBatchBinID]) AS [Lines] ON [Lines].[ProdWHBatchBinID] = [WMS_ProdWHBatchBin].[ID]
+    WHERE [WMS_ProdWHBatchBin].[BinLocationID] <> -99
+GO
+
+-- The order's commitments put back from its batch lines as they now stand.
+CREATE PROCEDURE [dbo].[UpdateCustOrdCommitments] @CustomerOrderID bigint
+AS
+UPDATE [WMS_ProdWHBatch] SET [CommittedQty] = [CommittedQty] + [Lines].[SOHQuantity]
+FROM [WMS_ProdWHBatch] INNER JOIN (
+    SELECT SUM(CASE WHEN [D].[SOHQtyShipped] > [D].[SOHQtyOrdered] THEN [D].[SOHQtyShipped] ELSE [D].[SOHQtyOrdered] END) AS [SOHQuantity],
+           CASE WHEN [Batch].[ID] IS NOT NULL THEN [Batch].[ID] ELSE [D].[SerialBatchID] END AS [BatchID]
+    FROM [CustomerOrderBatchDetail] AS [D]
+    LEFT JOIN [WMS_ProdWHBatchBin] AS [Bin] ON [Bin].[ID] = [D].[ProdWHBatchBinID]
+    LEFT JOIN [WMS_ProdWHBatch] AS [Batch] ON [Batch].[ProductID] = [Bin].[ProductID] AND [Batch].[PrincipalID] = [Bin].[PrincipalID] AND [Batch].[WarehouseID] = [Bin].[WarehouseID]
+        AND [Batch].[Serial_Batch] = [Bin].[Serial_Batch] AND [Batch].[GradeID] = [Bin].[GradeID]
+        AND ([Batch].[UseByDate] = [Bin].[UseByDate] OR ([Batch].[UseByDate] IS NULL AND [Bin].[UseByDate] IS NULL))
+        AND ([Batch].[MfgDate] = [Bin].[MfgDate] OR ([Batch].[MfgDate] IS NULL AND [Bin].[MfgDate] IS NULL))
+    WHERE [D].[CustomerOrderID] = @CustomerOrderID
+    GROUP BY [D].[SerialBatchID], [Batch].[ID]) AS [Lines] ON [Lines].[BatchID] = [WMS_ProdWHBatch].[ID]
+GO
+
+-- One picked batch line of the order, in the arguments' order (clsServerQueue): its stock row
+-- (the order's principal and warehouse, the bin, batch, grade, dates and stock notes), quantities
+-- in the line's unit and in stock units; an unpicked line of the same batch and grade gives way
+-- to it. The order line's shipped quantity adds it.
+CREATE PROCEDURE [dbo].[SaveCustOrdBatchLine] @CustomerOrderID bigint, @CustomerOrderLineID bigint, @SerialBatch nvarchar(255), @QtyOrdered decimal(18,6),
+    @QtyShipped decimal(18,6), @QtyPicked decimal(18,6), @PickedFlag int, @BinLocationID bigint, @GradeID bigint, @UseByDate datetime, @MfgDate datetime,
+    @PackageID bigint, @ScannedFlag int, @PickUOMPickedQty decimal(18,6), @PickUOMShippedQty decimal(18,6), @PickProdAltUOMID bigint, @ProductID bigint,
+    @NotesID bigint = 0, @StockNotes nvarchar(max) = NULL, @LabelPrintCount int = 0
+AS
+DECLARE @PrincipalID bigint
+DECLARE @WarehouseID bigint
+DECLARE @Conversion float
+DECLARE @BatchBinID bigint
+DECLARE @BatchID bigint
+SELECT @PrincipalID = [PrincipalID] FROM [CustomerOrder] WHERE [ID] = @CustomerOrderID
+SELECT @WarehouseID = [WarehouseID] FROM [CustomerOrder] WHERE [ID] = @CustomerOrderID
+IF ISNULL(@ProductID, 0) = 0
+    SELECT @ProductID = [ProductID] FROM [CustomerOrderLine] WHERE [ID] = @CustomerOrderLineID
+SET @Conversion = ISNULL((SELECT [ProdAltUOM].[ConversionQty] FROM [CustomerOrderLine] INNER JOIN [ProdAltUOM] ON [ProdAltUOM].[ID] = [CustomerOrderLine].[ProductUOMID]
+                          WHERE [CustomerOrderLine].[ID] = @CustomerOrderLineID AND [ProdAltUOM].[ConversionQty] <> 0), 1)
+SELECT @BatchBinID = [ID] FROM [WMS_ProdWHBatchBin] WHERE [PrincipalID] = @PrincipalID AND [ProductID] = @ProductID AND [WarehouseID] = @WarehouseID
+    AND [BinLocationID] = @BinLocationID AND [Serial_Batch] = ISNULL(@SerialBatch, '') AND [GradeID] = ISNULL(@GradeID, 0) AND [StockNotesID] = ISNULL(@NotesID, 0)
+    AND ([UseByDate] = @UseByDate OR ([UseByDate] IS NULL AND @UseByDate IS NULL)) AND ([MfgDate] = @MfgDate OR ([MfgDate] IS NULL AND @MfgDate IS NULL))
+SELECT @BatchID = [ID] FROM [WMS_ProdWHBatch] WHERE [PrincipalID] = @PrincipalID AND [ProductID] = @ProductID AND [WarehouseID] = @WarehouseID
+    AND [Serial_Batch] = ISNULL(@SerialBatch, '') AND [GradeID] = ISNULL(@GradeID, 0)
+    AND ([UseByDate] = @UseByDate OR ([UseByDate] IS NULL AND @UseByDate IS NULL)) AND ([MfgDate] = @MfgDate OR ([MfgDate] IS NULL AND @MfgDate IS NULL))
+DELETE FROM [CustomerOrderBatchDetail] WHERE [CustomerOrderLineID] = @CustomerOrderLineID AND [QtyShipped] = 0 AND [QtyPicked] = 0
+    AND [SerialBatch] = ISNULL(@SerialBatch, '') AND [GradeID] = ISNULL(@GradeID, 0)
+INSERT INTO [CustomerOrderBatchDetail] ([CustomerOrderID], [CustomerOrderLineID], [ProductID], [ProdWHBatchBinID], [SerialBatchID], [SerialBatch], [GradeID], [UseByDate], [MfgDate],
+    [QtyOrdered], [QtyPicked], [QtyShipped], [SOHQtyOrdered], [SOHQtyShipped], [PackageID], [PickedFlag], [ScannedFlag], [PickProdAltUOMID], [PickUOMPickedQty], [PickUOMShippedQty])
+VALUES (@CustomerOrderID, @CustomerOrderLineID, @ProductID, ISNULL(@BatchBinID, 0), ISNULL(@BatchID, 0), ISNULL(@SerialBatch, ''), ISNULL(@GradeID, 0), @UseByDate, @MfgDate,
+    @QtyOrdered, @QtyPicked, @QtyShipped, @QtyOrdered * @Conversion, @QtyShipped * @Conversion, ISNULL(@PackageID, 0), ISNULL(@PickedFlag, 0), ISNULL(@ScannedFlag, 0),
+    ISNULL(@PickProdAltUOMID, 0), ISNULL(@PickUOMPickedQty, 0), ISNULL(@PickUOMShippedQty, 0))
+UPDATE [CustomerOrderLine] SET [QtyShipped] = [QtyShipped] + @QtyShipped WHERE [ID] = @CustomerOrderLineID
+GO
+
+-- Stock a handheld picked from another bin than the one it stood in: @Qty (the line's unit) of the
+-- batch moved from its row in @FromBinLocationID to its row in @ToBinLocationID (made when the bin
+-- holds none), with the two movement transactions (StockTransType.STOCKMOVEMENT, 3).
+CREATE PROCEDURE [dbo].[PickCustOrderkMoveStock] @CustomerOrderLineID bigint, @FromBinLocationID bigint, @Qty decimal(18,6), @SerialBatch nvarchar(255), @GradeID bigint,
+    @UseByDate datetime, @MfgDate datetime, @ToBinLocationID bigint, @UserID bigint, @ProductID bigint = 0
+AS
+DECLARE @CustomerOrderID bigint
+DECLARE @FromID bigint
+DECLARE @ToID bigint
+DECLARE @Conversion float
+DECLARE @SOHQty decimal(18,6)
+SELECT @CustomerOrderID = [CustomerOrderID] FROM [CustomerOrderLine] WHERE [ID] = @CustomerOrderLineID
+IF ISNULL(@ProductID, 0) = 0
+    SELECT @ProductID = [ProductID] FROM [CustomerOrderLine] WHERE [ID] = @CustomerOrderLineID
+SET @Conversion = ISNULL((SELECT [ProdAltUOM].[ConversionQty] FROM [CustomerOrderLine] INNER JOIN [ProdAltUOM] ON [ProdAltUOM].[ID] = [CustomerOrderLine].[ProductUOMID]
+                          WHERE [CustomerOrderLine].[ID] = @CustomerOrderLineID AND [ProdAltUOM].[ConversionQty] <> 0), 1)
+SET @SOHQty = @Qty * @Conversion
+SELECT @FromID = MIN([Bin].[ID]) FROM [WMS_ProdWHBatchBin] AS [Bin] INNER JOIN [CustomerOrder] AS [CO] ON [CO].[ID] = @CustomerOrderID
+WHERE [Bin].[PrincipalID] = [CO].[PrincipalID] AND [Bin].[WarehouseID] = [CO].[WarehouseID] AND [Bin].[ProductID] = @ProductID AND [Bin].[BinLocationID] = @FromBinLocationID
+    AND [Bin].[Serial_Batch] = ISNULL(@SerialBatch, '') AND [Bin].[GradeID] = ISNULL(@GradeID, 0)
+    AND ([Bin].[UseByDate] = @UseByDate OR ([Bin].[UseByDate] IS NULL AND @UseByDate IS NULL)) AND ([Bin].[MfgDate] = @MfgDate OR ([Bin].[MfgDate] IS NULL AND @MfgDate IS NULL))
+IF NOT EXISTS (SELECT 1 FROM [WMS_ProdWHBatchBin] AS [Bin] INNER JOIN [WMS_ProdWHBatchBin] AS [Source] ON [Source].[ID] = @FromID
+               WHERE [Bin].[BinLocationID] = @ToBinLocationID AND [Bin].[PrincipalID] = [Source].[PrincipalID] AND [Bin].[WarehouseID] = [Source].[WarehouseID]
+                 AND [Bin].[ProductID] = [Source].[ProductID] AND [Bin].[Serial_Batch] = [Source].[Serial_Batch] AND [Bin].[GradeID] = [Source].[GradeID] AND [Bin].[StockNotesID] = [Source].[StockNotesID]
+                 AND ([Bin].[UseByDate] = [Source].[UseByDate] OR ([Bin].[UseByDate] IS NULL AND [Source].[UseByDate] IS NULL))
+                 AND ([Bin].[MfgDate] = [Source].[MfgDate] OR ([Bin].[MfgDate] IS NULL AND [Source].[MfgDate] IS NULL)))
+    INSERT INTO [WMS_ProdWHBatchBin] ([PrincipalID], [ProductID], [WarehouseID], [BinLocationID], [GradeID], [Serial_Batch], [UseByDate], [MfgDate], [StockNotesID])
+    SELECT [PrincipalID], [ProductID], [WarehouseID], @ToBinLocationID, [GradeID], [Serial_Batch], [UseByDate], [MfgDate], [StockNotesID] FROM [WMS_ProdWHBatchBin] WHERE [ID] = @FromID
+SELECT @ToID = MIN([Bin].[ID]) FROM [WMS_ProdWHBatchBin] AS [Bin] INNER JOIN [WMS_ProdWHBatchBin] AS [Source] ON [Source].[ID] = @FromID
+WHERE [Bin].[BinLocationID] = @ToBinLocationID AND [Bin].[PrincipalID] = [Source].[PrincipalID] AND [Bin].[WarehouseID] = [Source].[WarehouseID]
+    AND [Bin].[ProductID] = [Source].[ProductID] AND [Bin].[Serial_Batch] = [Source].[Serial_Batch] AND [Bin].[GradeID] = [Source].[GradeID] AND [Bin].[StockNotesID] = [Source].[StockNotesID]
+    AND ([Bin].[UseByDate] = [Source].[UseByDate] OR ([Bin].[UseByDate] IS NULL AND [Source].[UseByDate] IS NULL))
+    AND ([Bin].[MfgDate] = [Source].[MfgDate] OR ([Bin].[MfgDate] IS NULL AND [Source].[MfgDate] IS NULL))
+UPDATE [WMS_ProdWHBatchBin] SET [SOHQty] = [SOHQty] - @SOHQty, [LastMovement] = GETDATE() WHERE [ID] = @FromID
+UPDATE [WMS_ProdWHBatchBin] SET [SOHQty] = [SOHQty] + @SOHQty, [LastMovement] = GETDATE() WHERE [ID] = @ToID
+INSERT INTO [WMS_StockTransaction] ([PrincipalID], [ProductID], [WarehouseID], [BinLocationID], [Serial_Batch], [GradeID], [Qty], [TransactionQty], [TransactionDate], [TransactionType],
+    [DocumentDate], [ReferenceID], [ReferenceDetailLineID], [Reference], [UserID], [UOMID], [UseByDate], [MfgDate], [StockNotesID])
+SELECT [Bin].[PrincipalID], [Bin].[ProductID], [Bin].[WarehouseID], [Bin].[BinLocationID], [Bin].[Serial_Batch], [Bin].[GradeID],
+    CASE WHEN [Bin].[ID] = @FromID THEN -@SOHQty ELSE @SOHQty END, CASE WHEN [Bin].[ID] = @FromID THEN -@Qty ELSE @Qty END, GETDATE(), 3,
+    GETDATE(), @CustomerOrderID, @CustomerOrderLineID, [CO].[OrderNo], @UserID, [COL].[ProductUOMID], [Bin].[UseByDate], [Bin].[MfgDate], [Bin].[StockNotesID]
+FROM [WMS_ProdWHBatchBin] AS [Bin] INNER JOIN [CustomerOrderLine] AS [COL] ON [COL].[ID] = @CustomerOrderLineID INNER JOIN [CustomerOrder] AS [CO] ON [CO].[ID] = @CustomerOrderID
+WHERE [Bin].[ID] IN (@FromID, @ToID)
+GO
+
+-- The order picked: the stock of its batch lines moved from their rows into the order's dispatch
+-- bin (rows made there when missing, with the movement transactions) and reserved there, or, with
+-- no dispatch bin, reserved in their own rows; the order marked picked by the user. The last
+-- argument (the queue always passes 0) is not used: no caller says what it stands for.
+CREATE PROCEDURE [dbo].[PickCustOrder] @CustomerOrderID bigint, @UserID bigint, @Option int = 0
+AS
+DECLARE @DispatchBinID bigint
+SELECT @DispatchBinID = ISNULL([DispatchBinID], 0) FROM [CustomerOrder] WHERE [ID] = @CustomerOrderID
+IF @DispatchBinID > 0
+BEGIN
+    INSERT INTO [WMS_ProdWHBatchBin] ([PrincipalID], [ProductID], [WarehouseID], [BinLocationID], [GradeID], [Serial_Batch], [UseByDate], [MfgDate], [StockNotesID])
+    SELECT DISTINCT [Bin].[PrincipalID], [Bin].[ProductID], [Bin].[WarehouseID], @DispatchBinID, [Bin].[GradeID], [Bin].[Serial_Batch], [Bin].[UseByDate], [Bin].[MfgDate], [Bin].[StockNotesID]
+    FROM [CustomerOrderBatchDetail] AS [D] INNER JOIN [WMS_ProdWHBatchBin] AS [Bin] ON [Bin].[ID] = [D].[ProdWHBatchBinID]
+    WHERE [D].[CustomerOrderID] = @CustomerOrderID AND [D].[SOHQtyShipped] <> 0 AND NOT EXISTS (
+        SELECT 1 FROM [WMS_ProdWHBatchBin] AS [Dsp] WHERE [Dsp].[BinLocationID] = @DispatchBinID AND [Dsp].[PrincipalID] = [Bin].[PrincipalID] AND [Dsp].[WarehouseID] = [Bin].[WarehouseID]
+            AND [Dsp].[ProductID] = [Bin].[ProductID] AND [Dsp].[Serial_Batch] = [Bin].[Serial_Batch] AND [Dsp].[GradeID] = [Bin].[GradeID] AND [Dsp].[StockNotesID] = [Bin].[StockNotesID]
+            AND ([Dsp].[UseByDate] = [Bin].[UseByDate] OR ([Dsp].[UseByDate] IS NULL AND [Bin].[UseByDate] IS NULL))
+            AND ([Dsp].[MfgDate] = [Bin].[MfgDate] OR ([Dsp].[MfgDate] IS NULL AND [Bin].[MfgDate] IS NULL)))
+    INSERT INTO [WMS_StockTransaction] ([PrincipalID], [ProductID], [WarehouseID], [BinLocationID], [Serial_Batch], [GradeID], [Qty], [TransactionQty], [TransactionDate], [TransactionType],
+        [DocumentDate], [ReferenceID], [ReferenceDetailLineID], [Reference], [UserID], [UOMID], [UseByDate], [MfgDate], [StockNotesID], [PackageID])
+    SELECT [Bin].[PrincipalID], [Bin].[ProductID], [Bin].[WarehouseID], [Moves].[BinLocationID], [Bin].[Serial_Batch], [Bin].[GradeID], [Moves].[Sign] * [D].[SOHQtyShipped],
+        [Moves].[Sign] * [D].[QtyShipped], GETDATE(), 3, GETDATE(), @CustomerOrderID, [D].[CustomerOrderLineID], [CO].[OrderNo], @UserID, [COL].[ProductUOMID],
+        [Bin].[UseByDate], [Bin].[MfgDate], [Bin].[StockNotesID], [D].[PackageID]
+    FROM [CustomerOrderBatchDetail] AS [D] INNER JOIN [WMS_ProdWHBatchBin] AS [Bin] ON [Bin].[ID] = [D].[ProdWHBatchBinID]
+    INNER JOIN [CustomerOrder] AS [CO] ON [CO].[ID] = [D].[CustomerOrderID] INNER JOIN [CustomerOrderLine] AS [COL] ON [COL].[ID] = [D].[CustomerOrderLineID]
+    INNER JOIN (SELECT -1 AS [Sign], [ID], [BinLocationID] FROM [WMS_ProdWHBatchBin] UNION ALL SELECT 1, [ID], @DispatchBinID FROM [WMS_ProdWHBatchBin]) AS [Moves] ON [Moves].[ID] = [Bin].[ID]
+    WHERE [D].[CustomerOrderID] = @CustomerOrderID AND [D].[SOHQtyShipped] <> 0 AND [Bin].[BinLocationID] <> @DispatchBinID
+    UPDATE [WMS_ProdWHBatchBin] SET [SOHQty] = [SOHQty] - [Lines].[SOHQuantity], [LastMovement] = GETDATE()
+    FROM [WMS_ProdWHBatchBin] INNER JOIN (
+        SELECT SUM([SOHQtyShipped]) AS [SOHQuantity], [ProdWHBatchBinID] FROM [CustomerOrderBatchDetail]
+        WHERE [CustomerOrderID] = @CustomerOrderID GROUP BY [ProdWHBatchBinID]) AS [Lines] ON [Lines].[ProdWHBatchBinID] = [WMS_ProdWHBatchBin].[ID]
+    WHERE [WMS_ProdWHBatchBin].[BinLocationID] <> @DispatchBinID
+    UPDATE [WMS_ProdWHBatchBin] SET [SOHQty] = [SOHQty] + [Lines].[MovedQuantity], [ReservedQty] = [ReservedQty] + [Lines].[SOHQuantity], [LastMovement] = GETDATE()
+    FROM [WMS_ProdWHBatchBin] INNER JOIN (
+        SELECT SUM([D].[SOHQtyShipped]) AS [SOHQuantity], SUM(CASE WHEN [Bin].[BinLocationID] <> @DispatchBinID THEN [D].[SOHQtyShipped] ELSE 0 END) AS [MovedQuantity],
+               [Bin].[PrincipalID], [Bin].[WarehouseID], [Bin].[ProductID], [Bin].[Serial_Batch], [Bin].[GradeID], [Bin].[UseByDate], [Bin].[MfgDate], [Bin].[StockNotesID]
+        FROM [CustomerOrderBatchDetail] AS [D] INNER JOIN [WMS_ProdWHBatchBin] AS [Bin] ON [Bin].[ID] = [D].[ProdWHBatchBinID]
+        WHERE [D].[CustomerOrderID] = @CustomerOrderID
+        GROUP BY [Bin].[PrincipalID], [Bin].[WarehouseID], [Bin].[ProductID], [Bin].[Serial_Batch], [Bin].[GradeID], [Bin].[UseByDate], [Bin].[MfgDate], [Bin].[StockNotesID]) AS [Lines]
+    ON [Lines].[PrincipalID] = [WMS_ProdWHBatchBin].[PrincipalID] AND [Lines].[WarehouseID] = [WMS_ProdWHBatchBin].[WarehouseID] AND [Lines].[ProductID] = [WMS_ProdWHBatchBin].[ProductID]
+        AND [Lines].[Serial_Batch] = [WMS_ProdWHBatchBin].[Serial_Batch] AND [Lines].[GradeID] = [WMS_ProdWHBatchBin].[GradeID] AND [Lines].[StockNotesID] = [WMS_ProdWHBatchBin].[StockNotesID]
+        AND ([Lines].[UseByDate] = [WMS_ProdWHBatchBin].[UseByDate] OR ([Lines].[UseByDate] IS NULL AND [WMS_ProdWHBatchBin].[UseByDate] IS NULL))
+        AND ([Lines].[MfgDate] = [WMS_ProdWHBatchBin].[MfgDate] OR ([Lines].[MfgDate] IS NULL AND [WMS_ProdWHBatchBin].[MfgDate] IS NULL))
+    WHERE [WMS_ProdWHBatchBin].[BinLocationID] = @DispatchBinID
+END
+ELSE
+    UPDATE [WMS_ProdWHBatchBin] SET [ReservedQty] = [ReservedQty] + [Lines].[SOHQuantity]
+    FROM [WMS_ProdWHBatchBin] INNER JOIN (
+        SELECT SUM([SOHQtyShipped]) AS [SOHQuantity], [ProdWHBatchBinID] FROM [CustomerOrderBatchDetail]
+        WHERE [CustomerOrderID] = @CustomerOrderID AND [ProdWHBatchBinID] > 0 GROUP BY [ProdWHBatchBinID]) AS [Lines] ON [Lines].[ProdWHBatchBinID] = [WMS_ProdWHBatchBin].[ID]
+    WHERE [WMS_ProdWHBatchBin].[BinLocationID] <> -99
+UPDATE [CustomerOrder] SET [WasPicked] = 1, [PickedByUserID] = @UserID, [LastUpdated] = GETDATE() WHERE [ID] = @CustomerOrderID
+GO
