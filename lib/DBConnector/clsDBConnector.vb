@@ -200,7 +200,10 @@ Public MustInherit Class clsDBConnector
     Public Function GetDataTable(ByVal sSQL As String, Optional ByVal htParameters As Hashtable = Nothing) As DataTable Implements IDatabaseInterface.GetDataTable
         Dim dtsData As DataSet = GetDataSet(sSQL, "Table", htParameters)
         If dtsData Is Nothing OrElse dtsData.Tables.Count = 0 Then Return Nothing
-        Return dtsData.Tables(0)
+        ' Taken out of its DataSet: callers add it to their own (clsPrinting's report dataset).
+        Dim dtbData As DataTable = dtsData.Tables(0)
+        dtsData.Tables.Remove(dtbData)
+        Return dtbData
     End Function
 
     Public Function GetDataView(ByVal sSQL As String, Optional ByVal htParameters As Hashtable = Nothing) As DataView Implements IDatabaseInterface.GetDataView

@@ -201,4 +201,41 @@ Public Class ClientTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub CustomerRatePrinting_AsksForTheCustomer_AndItsReportHoldsTheCustomersPrices()
+        ' A customer-and-product pricing code (its tables' type enums: debtor 1, product 11) pricing both products for CUST02.
+        For Each sSQL As String In {"INSERT INTO [Debtor] ([DebtorNo], [DebtorName]) VALUES ('CUST01', 'Harbour Foods'), ('CUST02', 'Northside Traders')",
+                                    "INSERT INTO [Product] ([Code], [LongDescription]) VALUES ('PRD01', 'Olive oil 1L'), ('PRD02', 'Rice 5kg')",
+                                    "INSERT INTO [Param] ([Param], [Code], [NumField1]) VALUES ('PRICING_TABLE_TYPE_ENUM', 'DEBTOR', 1), ('PRICING_TABLE_TYPE_ENUM', 'PRODUCT', 11)",
+                                    "INSERT INTO [Param] ([Param], [Code], [NumField1]) SELECT 'PRICING_TABLE', [Code], [ID] FROM [Param] WHERE [Param] = 'PRICING_TABLE_TYPE_ENUM'",
+                                    "INSERT INTO [PricingHeader] ([PricingTableTypeID_1], [PricingTableID_1], [PricingTableTypeID_2], [PricingTableID_2]) SELECT D.[ID], 2, P.[ID], [Product].[ID] FROM [Param] AS D, [Param] AS P, [Product] WHERE D.[Param] = 'PRICING_TABLE' AND D.[Code] = 'DEBTOR' AND P.[Param] = 'PRICING_TABLE' AND P.[Code] = 'PRODUCT'",
+                                    "INSERT INTO [PricingEffectiveDate] ([PricingHeaderID], [EffectiveDate], [FixedValue]) SELECT [ID], '20260101', 10 + [ID] FROM [PricingHeader]"}
+            Assert.True(gtypConnection.dbcConnector.ExecSQL(sSQL), sSQL)
+        Next
+        Assert.True(gsecSecurity.Login("admin", "admin", False))
+        Using frmMain As New frmMenu
+            gchlHandler.ApplicationObject = frmMain
+            frmMain.Show()
+            Dim lstScreens As ListBox = frmMain.Controls.OfType(Of ListBox).Single
+            Dim sAsked As String = Nothing
+            WhenShown(Of DBStructure.frmCustomerPriceListPrinting)(Sub(frmShown)
+                                                                      sAsked = frmShown.Text
+                                                                      CType(frmShown.Controls.Find("btnExit", True).Single, Button).PerformClick()
+                                                                  End Sub)
+            lstScreens.SelectedIndex = lstScreens.Items.Cast(Of Object).Select(Function(oItem) lstScreens.GetItemText(oItem)).ToList.IndexOf("Customer Rate Printing")
+            frmMain.OpenScreen()
+            Assert.Equal("Customer Price List", sAsked)
+        End Using
+        ' The report CustomerPricingPrinting.PrintPriceList prints for CUST02, with its conditions.
+        Dim dtsReport As DataSet = Nothing
+        Dim sReportXML As String = ""
+        Assert.True(DBStructure.clsPrinting.GetPrintingData("PRICING_CUSTOMER_RATES", dtsReport, sReportXML, New Hashtable, gtypConnection,
+                                                            New Hashtable From {{"%customerid%", 2}, {"%date_effective%", gtypConnection.dbcConnector.Date2SQL(Today)},
+                                                                                {"%datefrom_fordisplay%", gtypConnection.dbcConnector.Date2SQL(Today)}, {"%dateto_fordisplay%", gtypConnection.dbcConnector.Date2SQL(Today)},
+                                                                                {"%pricing_condition%", ""}}))
+        Assert.Contains("%PRODUCT_CODE%", sReportXML)
+        Assert.Equal({"PRD01 11", "PRD02 12"}, dtsReport.Tables(0).Rows.Cast(Of DataRow).Select(Function(drw) drw("PRODUCT_CODE").ToString & " " & Val(drw("PRICE").ToString)))
+        Assert.Equal("Northside Traders", dtsReport.Tables(0).Rows(0)("CUSTOMER_NAME"))
+    End Sub
+
 End Class
