@@ -238,4 +238,14 @@ Public Class ClientTests
         Assert.Equal("Northside Traders", dtsReport.Tables(0).Rows(0)("CUSTOMER_NAME"))
     End Sub
 
+    <Fact>
+    Public Sub Messages_ShowTheirTexts_NotTheirKeys()
+        ' The fresh database has no TAX rows: the default tax class reports that its code is not set up.
+        gchlHandler.GetMessageHistory()
+        DBStructure.clsTax.GetDefaultTaxClass(gtypConnection)
+        Dim sShown As String = gchlHandler.GetMessageHistory()
+        Assert.Contains("is not set up", sShown)
+        Assert.DoesNotContain("clsTax_1", sShown)
+    End Sub
+
 End Class
