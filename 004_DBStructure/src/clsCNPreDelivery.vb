@@ -490,7 +490,7 @@ Public Class clsCNPreDelivery
                 Exit Try
             End If
 
-            typCNPreDelivery.ConfirmationResultID = clsParamVar.GetID(typConnection, "PREDELIVERY_CONFIRM_RESULT", 10, ReturnTypes.ID, False)
+            typCNPreDelivery.ConfirmationResultID = clsParamVar.GetID(typConnection, "PREDELIVERY_CONFIRM_RESULT", 10, ReturnTypes.NumField1, False)
             typCNPreDelivery.SenderReceiverID = lSenderReceiverID
             typCNPreDelivery.CNPreDeliveryLines = New List(Of cls_TMS_CNPreDeliveryLine)
 
@@ -581,7 +581,7 @@ Public Class clsCNPreDelivery
             Dim typSMSTemplate As cls_SMSTemplate
             ' The SMS template is found through the EXPORT_MAILING_TYPE parameter value. A
             ' template ID of 0 means none is set up.
-            Dim lForID As Long = clsParamVar.GetID(typConnection, "EXPORT_MAILING_TYPE", 34, ReturnTypes.ID, False)
+            Dim lForID As Long = clsParamVar.GetID(typConnection, "EXPORT_MAILING_TYPE", 34, ReturnTypes.NumField1, False)
 
             typSMSTemplate = clsSMSTemplate.GetSMSTemplate("WHERE TemplateForID = " & lForID, typConnection)
             If typSMSTemplate.ID = 0 Then

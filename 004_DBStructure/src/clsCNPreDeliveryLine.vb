@@ -72,7 +72,7 @@ Public Class clsCNPreDeliveryLine
 
                 ' Update the consignment to reflect the pre-advice outcome
 
-                If typCNPreDelivery.ConfirmationResultID = clsParamVar.GetID(typConnection, "PREDELIVERY_CONFIRM_RESULT", 1, ReturnTypes.ID, False) Then
+                If typCNPreDelivery.ConfirmationResultID = clsParamVar.GetID(typConnection, "PREDELIVERY_CONFIRM_RESULT", 1, ReturnTypes.NumField1, False) Then
 
                     sSQL = sSQL & "UPDATE TMS_Consignment SET PreDeliveryCompleted = 1, PreDeliveryBookinDate = " & typConnection.dbcConnector.Date2SQL(CNPreDeliveryLine.ConfirmedDeliveryDate)
                     sSQL = sSQL & ", PreDeliveryRejected = 0 "
@@ -82,7 +82,7 @@ Public Class clsCNPreDeliveryLine
 
                 ' A rejection clears PreDeliveryCompleted but leaves PreDeliveryBookinDate as it
                 ' was.
-                If typCNPreDelivery.ConfirmationResultID = clsParamVar.GetID(typConnection, "PREDELIVERY_CONFIRM_RESULT", 9, ReturnTypes.ID, False) Then
+                If typCNPreDelivery.ConfirmationResultID = clsParamVar.GetID(typConnection, "PREDELIVERY_CONFIRM_RESULT", 9, ReturnTypes.NumField1, False) Then
 
                     sSQL = sSQL & "UPDATE TMS_Consignment SET PreDeliveryCompleted = 0, PreDeliveryRejected = 1 WHERE ID = " & CNPreDeliveryLine.ConsignmentID
 

@@ -622,7 +622,7 @@ Partial Public Class clsCommonFunctions
             ' Yes only when the numeric value equals the ID of the Yes entry in the "YESNO"
             ' parameter list, not the number 1. Val gives 0 for empty or non-numeric text, so such
             ' input is No unless that ID is 0.
-            If (Val(sValue) = clsParamVar.GetID(typConnection, "YESNO", Enums.YesNoType.Yes, Enums.ReturnTypes.ID, False)) Then
+            If (Val(sValue) = clsParamVar.GetID(typConnection, "YESNO", Enums.YesNoType.Yes, Enums.ReturnTypes.NumField1, False)) Then
                 Return Enums.YesNoType.Yes
             Else
                 Return Enums.YesNoType.No

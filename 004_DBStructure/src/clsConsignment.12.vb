@@ -49,16 +49,16 @@ Partial Public Class clsConsignment : Implements iGetDetails
             ' the delivery depot's planning row is removed.
             sNewConsignmentLineSQL = "IF EXISTS(SELECT ID FROM TMS_ManifestLine WHERE ConsignmentID = " & typConsignment.ID & " AND ManifestType = " & e_ManifestType.Collection
             sNewConsignmentLineSQL &= " AND LineStatusID IN("
-            sNewConsignmentLineSQL &= clsParamVar.GetID(typConnection, "TRACKING_STATUS", CInt(e_TrackingStatus.CollectedByAgent), ReturnTypes.ID, False)
-            sNewConsignmentLineSQL &= ", " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", CInt(e_TrackingStatus.DirectedToDepot), ReturnTypes.ID, False)
+            sNewConsignmentLineSQL &= clsParamVar.GetID(typConnection, "TRACKING_STATUS", CInt(e_TrackingStatus.CollectedByAgent), ReturnTypes.NumField1, False)
+            sNewConsignmentLineSQL &= ", " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", CInt(e_TrackingStatus.DirectedToDepot), ReturnTypes.NumField1, False)
             sNewConsignmentLineSQL &= "))" & vbCrLf
             sNewConsignmentLineSQL &= " BEGIN " & vbCrLf
             sNewConsignmentLineSQL &= "    UPDATE TMS_ManifestLine SET ManifestType = " & e_ManifestType.Delivery
-            sNewConsignmentLineSQL &= " , LineStatusID = " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", CInt(e_TrackingStatus.DirectedToDepot), ReturnTypes.ID, False)
+            sNewConsignmentLineSQL &= " , LineStatusID = " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", CInt(e_TrackingStatus.DirectedToDepot), ReturnTypes.NumField1, False)
             sNewConsignmentLineSQL &= " WHERE ConsignmentID = " & typConsignment.ID
             sNewConsignmentLineSQL &= " END " & vbCrLf
             sNewConsignmentLineSQL &= " ELSE " & vbCrLf & " BEGIN "
-            sNewConsignmentLineSQL &= "    DELETE FROM TMS_ConsignmentPlanning WHERE ConsignmentID = " & typConsignment.ID & " AND LocationReferenceTypeID =  " & clsParamVar.GetID(typConnection, "TRACKING_LOCATION", CInt(e_TrackingLocation.Depot), ReturnTypes.ID, False)
+            sNewConsignmentLineSQL &= "    DELETE FROM TMS_ConsignmentPlanning WHERE ConsignmentID = " & typConsignment.ID & " AND LocationReferenceTypeID =  " & clsParamVar.GetID(typConnection, "TRACKING_LOCATION", CInt(e_TrackingLocation.Depot), ReturnTypes.NumField1, False)
             sNewConsignmentLineSQL &= "    AND LocationReferenceID = " & typConsignment.DeliveryDepotID
             sNewConsignmentLineSQL &= " END " & vbCrLf
           End If
@@ -67,11 +67,11 @@ Partial Public Class clsConsignment : Implements iGetDetails
           sNewConsignmentLineSQL = "IF EXISTS(SELECT ID FROM TMS_ManifestLine WHERE ConsignmentID = " & typConsignment.ID & " AND ManifestType = " & e_ManifestType.Delivery
           sNewConsignmentLineSQL &= " AND LineStatusID "
           sNewConsignmentLineSQL &= " IN("
-          sNewConsignmentLineSQL &= clsParamVar.GetID(typConnection, "TRACKING_STATUS", CInt(e_TrackingStatus.DirectedToDepot), ReturnTypes.ID, False)
+          sNewConsignmentLineSQL &= clsParamVar.GetID(typConnection, "TRACKING_STATUS", CInt(e_TrackingStatus.DirectedToDepot), ReturnTypes.NumField1, False)
           sNewConsignmentLineSQL &= "))" & vbCrLf
           sNewConsignmentLineSQL &= " BEGIN " & vbCrLf
           sNewConsignmentLineSQL &= "    UPDATE TMS_ManifestLine SET ManifestType = " & e_ManifestType.Collection
-          sNewConsignmentLineSQL &= " , LineStatusID = " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", 7, ReturnTypes.ID, False)
+          sNewConsignmentLineSQL &= " , LineStatusID = " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", 7, ReturnTypes.NumField1, False)
           sNewConsignmentLineSQL &= " WHERE ConsignmentID = " & typConsignment.ID
           sNewConsignmentLineSQL &= " END " & vbCrLf
           ' The depot tracking record is recreated only when all tracking records are configured
@@ -247,7 +247,7 @@ Partial Public Class clsConsignment : Implements iGetDetails
 
       sqlQuery.AppendLine(") AS Barcodes(Barcode) ON Barcodes.Barcode = TMS_CNItemLine.Barcode")
       ' Matches on consignments in the operational status looked up for -1 are ignored.
-      sqlQuery.AppendLine("WHERE TMS_Consignment.PhysicalStatusID <> " & clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", -1, ReturnTypes.ID, False))
+      sqlQuery.AppendLine("WHERE TMS_Consignment.PhysicalStatusID <> " & clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", -1, ReturnTypes.NumField1, False))
 
       ' A consignment with no item barcodes produces an empty VALUES list, so the routine returns
       ' before running the query.
@@ -302,7 +302,7 @@ Partial Public Class clsConsignment : Implements iGetDetails
       Dim strSQL As String
       ' The planning rows for this location reference type are repointed to the new pickup depot
       ' in the same batch as the consignment update.
-      Dim iLocationReferenceTypeID As Long = clsParamVar.GetID(typConnection, "TRACKING_LOCATION", 1, ReturnTypes.ID, False)
+      Dim iLocationReferenceTypeID As Long = clsParamVar.GetID(typConnection, "TRACKING_LOCATION", 1, ReturnTypes.NumField1, False)
       strSQL = String.Format("UPDATE TMS_Consignment SET PickupDepotID = {0} WHERE ID = {1}", lPickupDepotID, lConsignmentID) & vbCrLf
       strSQL &= String.Format("UPDATE TMS_ConsignmentPlanning SET LocationReferenceID = {0} WHERE ConsignmentID = {1} AND LocationReferenceTypeID = {2}", lPickupDepotID, lConsignmentID, iLocationReferenceTypeID) & vbCrLf
       bIsOk = typConnection.dbcConnector.ExecSQL(strSQL)

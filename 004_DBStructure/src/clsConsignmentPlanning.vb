@@ -391,7 +391,7 @@ Public Class clsConsignmentPlanning
                     typContainers = clsConsignmentContainer.GetTMS_ConsignmentContainerList("WHERE ConsignmentID = " & lConsignmentID, typConnection)
                 End If
             End If
-            If clsParamVar.GetFlag(typConnection, "FREIGHT_TYPE", ReturnTypes.NumField6, typConsignment.FreightTypeID, ReturnTypes.FlagField1, False) Then
+            If clsParamVar.GetFlag(typConnection, "FREIGHT_TYPE", ReturnTypes.NumField6, typConsignment.FreightTypeID, ReturnTypes.NumField37, False) Then
                 bIsFleetType = True
                 If typConsignment IsNot Nothing Then
                     typFleetLines = typConsignment.FleetLines
@@ -467,7 +467,7 @@ Public Class clsConsignmentPlanning
                 ' For freight types with the NumField36 flag, the whole consignment becomes a
                 ' single item record on the first line. Later lines get lQty 0, so the inner loop
                 ' creates nothing for them.
-                If clsParamVar.GetFlag(typConnection, "FREIGHT_TYPE", ReturnTypes.NumField6, typConsignment.FreightTypeID, ReturnTypes.FlagField1, False) Then
+                If clsParamVar.GetFlag(typConnection, "FREIGHT_TYPE", ReturnTypes.NumField6, typConsignment.FreightTypeID, ReturnTypes.NumField36, False) Then
                     lQty = 1
                     ' If not the first line then don't put items on this line
                     If l > 0 Then lQty = 0
@@ -562,7 +562,7 @@ Public Class clsConsignmentPlanning
                     If bUseSubbieLabelFormat Then
                         clsConsignment.PopulateSubcontractor(typConsignment, typConnection)
                         Dim typCustomerOrder As cls_CustomerOrder = clsCustomerOrder.GetCustomerOrder(typConsignment.CustomerOrderID, typConnection, True)
-                        typConsignment._SubContractor._CustomerIdentifier = clsParamVar.GetValue(typConnection, "SUBCONTRACTOR_CHARGE_ACCOUNTS", ReturnTypes.NumField6, typCustomerOrder.SubcontractorChargeAccountID, ReturnTypes.NumField1, False, False)
+                        typConsignment._SubContractor._CustomerIdentifier = clsParamVar.GetValue(typConnection, "SUBCONTRACTOR_CHARGE_ACCOUNTS", ReturnTypes.NumField6, typCustomerOrder.SubcontractorChargeAccountID, ReturnTypes.NumField16, False, False)
                         typCNItemLine.Barcode = clsConsignmentBarcode.GenerateBarcode(typConsignment, typCNItemLine, lItemRec, typConnection, enmSubbieLabelFormat, typCNItemLine.ArticleNumber, typCNItemLine.Barcode2D)
                     Else
                         'Otherwise get the barcodes as normal

@@ -43,7 +43,7 @@ Partial Public Class clsCustomerOrder
             sSQL = sSQL & ", LastUpdated = GetDate() WHERE ID In(" & String.Join(",", lstCustomerOrderID) & ")"
 
             'only allow the "Release for Picking" flag to be set / unset if Customer Order still has its ORIGINAL status ( ie not Allocated/Partially Allocated, Queued For Picking, Awaiting Picking., Picking or Picking Complete)
-            sSQL = sSQL & " And OperationalStatusID = " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.OpenOriginal, ReturnTypes.ID, False)
+            sSQL = sSQL & " And OperationalStatusID = " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.OpenOriginal, ReturnTypes.NumField1, False)
 
             ' Ensuring only those customer orders assigned to that user may be changed
             If bIsAssignedToSecurity = False Then
@@ -82,7 +82,7 @@ Partial Public Class clsCustomerOrder
             sSQL = sSQL & ", LastUpdated = GetDate() WHERE ID IN(" & String.Join(",", lstCustomerOrderID) & ")" & vbNewLine
 
             'only allow the assignment to be changed if Customer Order still has its ORIGINAL status 
-            sSQL = sSQL & " AND OperationalStatusID = " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.OpenOriginal, ReturnTypes.ID, False) & vbNewLine
+            sSQL = sSQL & " AND OperationalStatusID = " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.OpenOriginal, ReturnTypes.NumField1, False) & vbNewLine
 
         Catch ex As Exception
             sSQL = "EXEC LogCriticalError '" & System.Reflection.MethodBase.GetCurrentMethod().Name & "'"
@@ -195,8 +195,8 @@ Partial Public Class clsCustomerOrder
             newStockOrder.ETADate = typCustomerOrder.DeliveryDate
             newStockOrder.Reference = typCustomerOrder.Reference
             newStockOrder.CustomerReference = typCustomerOrder.Reference
-            newStockOrder.StatusID = clsParamVar.GetID(typConnection, "STOCK_ORDER_STATUS", StockOrderStatus.Entered, ReturnTypes.ID, False)
-            newStockOrder.FinancialStatusID = clsParamVar.GetID(typConnection, "STOCK_ORDER_FIN_STATUS", eStockOrderFinStatus.Entered, ReturnTypes.ID, False)
+            newStockOrder.StatusID = clsParamVar.GetID(typConnection, "STOCK_ORDER_STATUS", StockOrderStatus.Entered, ReturnTypes.NumField1, False)
+            newStockOrder.FinancialStatusID = clsParamVar.GetID(typConnection, "STOCK_ORDER_FIN_STATUS", eStockOrderFinStatus.Entered, ReturnTypes.NumField1, False)
             newStockOrder.IsTransfer = LANTAVIA.Enums.YesNoType.Yes
             newStockOrder.Principal = typCustomerOrder.Principal
             newStockOrder.Customer = typCustomerOrder.Principal.Customer
@@ -338,7 +338,7 @@ Partial Public Class clsCustomerOrder
                 Dim typCustOrderBulkSlip As cls_CustomerOrderBulkSlip = Nothing
                 typCustOrderBulkSlip = clsCustomerOrderBulkSlip.GetCustomerOrderBulkSlip(typCustomerOrder.BulkPickSlipID, typConnection)
                 ' A slip blocks cancelling only while it is assigned to a user and not despatched.
-                If typCustOrderBulkSlip.AssignedToID > 0 And typCustOrderBulkSlip.StatusID <> clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.Order_Despatched, ReturnTypes.ID, False) Then
+                If typCustOrderBulkSlip.AssignedToID > 0 And typCustOrderBulkSlip.StatusID <> clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.Order_Despatched, ReturnTypes.NumField1, False) Then
                     Dim typAssignedTo As cls_User = clsUser.GetUser(typCustOrderBulkSlip.AssignedToID, typConnection)
                     sMessage = typConnection.chlHandler.GetMLMessage("CancelCustomerOrder_4", {typCustOrderBulkSlip.SlipNumber, typAssignedTo.Username})       'Cant Cancel:\r\n\r\nThis order is on customer slip {0} which is still allocated to {1}.\r\n\r\nPlease revoke allocation or complete this slip first
                     Return sMessage
@@ -375,7 +375,7 @@ Partial Public Class clsCustomerOrder
             typCustomerOrder = Populate_CustomerOrderList(dsDB, typConnection, 0)(0)
 
             'Initial Check THAT the order can be cancelled
-            Select Case clsParamVar.GetEnum(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", typCustomerOrder.OperationalStatusID, ReturnTypes.ID, False)
+            Select Case clsParamVar.GetEnum(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", typCustomerOrder.OperationalStatusID, ReturnTypes.NumField1, False)
                 ' Allocated, partially allocated and import-deferred orders may be cancelled. An
                 ' original order may be cancelled only while it is not released for picking. Every
                 ' other status is refused here, before any transaction starts.
@@ -477,7 +477,7 @@ Partial Public Class clsCustomerOrder
                 ' Completed consignments are left alone, and only the first returned consignment
                 ' is updated.
                 sSQL = "SELECT ID, FinancialStatusID, PhysicalStatusID FROM TMS_Consignment WHERE CustomerOrderID = " & lCustomerOrderID
-                sSQL = sSQL & " AND PhysicalStatusID <> " & clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", eConsignOperStatus.Delivered, ReturnTypes.ID, False)
+                sSQL = sSQL & " AND PhysicalStatusID <> " & clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", eConsignOperStatus.Delivered, ReturnTypes.NumField1, False)
                 dsDB = typConnection.dbcConnector.GetDataSet(sSQL)
 
                 Select Case typConnection.dbcConnector.DatasetIsEmpty(dsDB)
@@ -486,18 +486,18 @@ Partial Public Class clsCustomerOrder
                     Case LANTAVIA.Enums.TrueFalseErrorType.True
 
                     Case LANTAVIA.Enums.TrueFalseErrorType.False
-                        Select Case clsParamVar.GetEnum(typConnection, "CONSIGN_FIN_STATUS", dsDB.Tables(0).Rows(0)("FinancialStatusID"), ReturnTypes.ID, False)
+                        Select Case clsParamVar.GetEnum(typConnection, "CONSIGN_FIN_STATUS", dsDB.Tables(0).Rows(0)("FinancialStatusID"), ReturnTypes.NumField1, False)
                             ' For deposit-related financial statuses, placed, collected and
                             ' complete consignments move to operational Deposited, and others keep
                             ' their current operational status. The financial status is left
                             ' unchanged.
                             Case eConsignFinStatus.Deposited, eConsignFinStatus.PendingDeposit, eConsignFinStatus.AwaitingDeposit
                                 Dim eOperStatus As eConsignOperStatus
-                                Select Case clsParamVar.GetEnum(typConnection, "CONSIGN_OPER_STATUS", dsDB.Tables(0).Rows(0)("PhysicalStatusID"), ReturnTypes.ID, False)
+                                Select Case clsParamVar.GetEnum(typConnection, "CONSIGN_OPER_STATUS", dsDB.Tables(0).Rows(0)("PhysicalStatusID"), ReturnTypes.NumField1, False)
                                     Case eConsignOperStatus.Placed, eConsignOperStatus.Collected, eConsignOperStatus.Complete
                                         eOperStatus = eConsignOperStatus.Deposited
                                     Case Else
-                                        eOperStatus = clsParamVar.GetEnum(typConnection, "CONSIGN_OPER_STATUS", dsDB.Tables(0).Rows(0)("PhysicalStatusID"), ReturnTypes.ID, False)
+                                        eOperStatus = clsParamVar.GetEnum(typConnection, "CONSIGN_OPER_STATUS", dsDB.Tables(0).Rows(0)("PhysicalStatusID"), ReturnTypes.NumField1, False)
                                 End Select
                                 bOK = clsConsignment.UpdateConsigmmentStatus(dsDB.Tables(0).Rows(0)("ID"), eOperStatus, typConnection, eConsignFinStatus.NoChange, True, False, Date.MinValue, -1)
                             Case Else

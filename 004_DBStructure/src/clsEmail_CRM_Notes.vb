@@ -96,7 +96,7 @@ Public Class clsEmail_CRM_Notes
                 ' CC comes from the manager's user record, not from the template's CCEmail.
                 .CC = typCCToUser.Email
 
-                .AddNewAddress(typSentToUser.Email, clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", EnumEmailLogDetailStatus.New_, ReturnTypes.id, False))
+                .AddNewAddress(typSentToUser.Email, clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", EnumEmailLogDetailStatus.New_, ReturnTypes.NumField1, False))
 
                 .RefNo = typNote.TxnNo
                 .Subject = typEmailTemplate.Subject

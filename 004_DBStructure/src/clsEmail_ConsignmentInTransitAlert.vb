@@ -116,7 +116,7 @@ Public Class clsEmail_ConsignmentInTransitAlert
                 If typSender.EmailAddress.Trim = "" Then
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, New Exception(typConnection.chlHandler.GetMLMessage("EmailTemplate_46", {typConsignment.Consignment_Number})), MsgBoxStyle.Critical)
                 Else
-                    typEmailLogLine.AddNewAddress(typSender.EmailAddress, clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", EnumEmailLogDetailStatus.New_, ReturnTypes.ID, False))
+                    typEmailLogLine.AddNewAddress(typSender.EmailAddress, clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", EnumEmailLogDetailStatus.New_, ReturnTypes.NumField1, False))
                 End If
             Next
 

@@ -33,7 +33,7 @@ Public Class clsEmail_CustomerOrder
             Else
                 Dim eReferenceType As ReferenceType = typEmailTemplate._ReceiverReferenceTypeeNum
 
-                If clsParamVar.GetClass(typConnection, "EXPORT_MAILING_TYPE", ReturnTypes.ID, eEmailAndExportType, False).GetFlagField(6) = 1 Then
+                If clsParamVar.GetClass(typConnection, "EXPORT_MAILING_TYPE", ReturnTypes.NumField1, eEmailAndExportType, False).GetFlagField(6) = 1 Then
                     listEmails = clsEmailDocumentTemplate.GetDocumentReceivers(eEmailAndExportType, typCustomerOrder.ID, typEmailTemplate.ReceiverEmailTypeID, typConnection)
                 Else
                     ' Legacy process

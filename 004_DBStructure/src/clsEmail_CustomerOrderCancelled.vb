@@ -100,7 +100,7 @@ Function_CleanUp:
             'Add the Email Receivers
             For Each typReceiver In typEmailReceivers
                 If typReceiver.EmailAddress.Trim <> "" Then
-                    typEmailLogLine.AddNewAddress(typReceiver.EmailAddress, clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", EnumEmailLogDetailStatus.New_, ReturnTypes.id, False))
+                    typEmailLogLine.AddNewAddress(typReceiver.EmailAddress, clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", EnumEmailLogDetailStatus.New_, ReturnTypes.NumField1, False))
                 End If
             Next
 

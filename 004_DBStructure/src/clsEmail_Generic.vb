@@ -40,7 +40,7 @@ Public Class clsEmail_Generic
                 ' Flag field 6 of the mailing type decides the receivers. When set, they come
                 ' straight from the document. Otherwise they are looked up as emails of the
                 ' template's reference type.
-                bSendText = clsParamVar.GetClass(typConnection, "EXPORT_MAILING_TYPE", LANTAVIA.Enums.ReturnTypes.ID, enuEmailType).GetFlagField(6) = 1
+                bSendText = clsParamVar.GetClass(typConnection, "EXPORT_MAILING_TYPE", LANTAVIA.Enums.ReturnTypes.NumField1, enuEmailType).GetFlagField(6) = 1
 
 
                 'Get the email address of the receiver, there should only be 1 receiver,the organizer of an event for exp. If you don't want to send/copy an email to an organizer just drop the cc in the emailrecord
@@ -130,7 +130,7 @@ Public Class clsEmail_Generic
                 With typEmailReceiverTemp
                     ' Receivers with blank addresses are skipped, so the line may end up with
                     ' fewer addresses than receivers.
-                    If .EmailAddress.Trim <> "" Then typEmailLogLine.AddNewAddress(typEmailReceiverTemp.EmailAddress, clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", 4, LANTAVIA.Enums.ReturnTypes.ID))
+                    If .EmailAddress.Trim <> "" Then typEmailLogLine.AddNewAddress(typEmailReceiverTemp.EmailAddress, clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", 4, LANTAVIA.Enums.ReturnTypes.NumField1))
                 End With
             Next
 
@@ -163,7 +163,7 @@ Public Class clsEmail_Generic
 
             If clsParamVar.GetFlag(typConnection, "EXPORT_MAILING_TYPE", 4, (typEmailLogLines._HeaderEmailAndExportType), 14) Then
                 reportDataItem = clsParamVar.GetNumericValue(typConnection, "EXPORT_MAILING_TYPE", 4, CStr(typEmailLogLines._HeaderEmailAndExportType), 22)
-                reportDataItemEnum = clsParamVar.GetEnum(typConnection, "LANTAVIA_FORMS_REPORT_ITEM", reportDataItem, LANTAVIA.Enums.ReturnTypes.ID)
+                reportDataItemEnum = clsParamVar.GetEnum(typConnection, "LANTAVIA_FORMS_REPORT_ITEM", reportDataItem, LANTAVIA.Enums.ReturnTypes.NumField1)
                 strGeneratedIdentifierLength = clsParamVar.GetValue(typConnection, "EXPORT_MAILING_TYPE", 4, (typEmailLogLines._HeaderEmailAndExportType), 17)
 
                 ' A mailing type without a report item gives an empty attachment list.

@@ -239,7 +239,7 @@ Public Class clsEmail_Notifications
                 End If
             End If
 
-            If clsParamVar.GetFlag(typConnection, "EXPORT_MAILING_TYPE", ReturnTypes.ID, typEmailLogLines._HeaderEmailAndExportType) Then
+            If clsParamVar.GetFlag(typConnection, "EXPORT_MAILING_TYPE", ReturnTypes.NumField1, typEmailLogLines._HeaderEmailAndExportType) Then
                 Using emailGeneric As New clsEmail_Generic
                     Dim orgRefId = typEmailLogLines.RefID
                     ' The generic export works on the event's ReferenceID, so RefID is swapped for

@@ -1145,7 +1145,7 @@ Public Class clsFleet
             sSQL &= "           FROM TMS_FuelTransaction " & vbNewLine
             ' The fuel-fill reading type ID is looked up from the ODOMETER_READ_TYPE parameter
             ' while the SQL is built and is embedded as a literal.
-            sSQL &= "           INNER JOIN TMS_OdometerReading ON TMS_OdometerReading.ReferenceID = TMS_FuelTransaction.ID AND TMS_OdometerReading.TypeID = " & DBStructure.clsParamVar.GetID(typConnection, "ODOMETER_READ_TYPE", eOdomReadingType.FuelTransaction, LANTAVIA.Enums.ReturnTypes.ID, False) & vbNewLine
+            sSQL &= "           INNER JOIN TMS_OdometerReading ON TMS_OdometerReading.ReferenceID = TMS_FuelTransaction.ID AND TMS_OdometerReading.TypeID = " & DBStructure.clsParamVar.GetID(typConnection, "ODOMETER_READ_TYPE", eOdomReadingType.FuelTransaction, LANTAVIA.Enums.ReturnTypes.NumField1, False) & vbNewLine
             sSQL &= "           WHERE TMS_FuelTransaction.FleetID = " & lFleetID & " AND Litres <> 0 " & vbNewLine
             sSQL &= "           ORDER BY TransDate DESC " & vbNewLine
             sSQL &= "        ) AS Lines ON Lines.FleetID = Fleet.ID " & vbNewLine
@@ -1167,7 +1167,7 @@ Public Class clsFleet
 
             ' eStatus is mapped to the matching VEHICLE_STATUS parameter ID, the same list
             ' PopulateFleetStatus reads back.
-            lID = DBStructure.clsParamVar.GetID(typConnection, "VEHICLE_STATUS", eStatus, LANTAVIA.Enums.ReturnTypes.ID, False)
+            lID = DBStructure.clsParamVar.GetID(typConnection, "VEHICLE_STATUS", eStatus, LANTAVIA.Enums.ReturnTypes.NumField1, False)
             ' The statement ends with "; " and a newline so it can be joined with others into one
             ' batch.
             sSQL = " UPDATE [Fleet] SET [FleetStatusID] = " & lID & " WHERE [ID] = " & lFleetID & "; " & vbNewLine

@@ -227,7 +227,7 @@ GP_EXIT:
 
             ' Read from the newly chosen row before any update. TextField15 holds the
             ' IMPORT_TEMPLATE_ORDER text used below to find the matching order row.
-            Dim sOrderParam As String = clsParamVar.GetValue(_typConnection, "IMPORT_TEMPLATE_FIELDS", ReturnTypes.ID, lNewID, ReturnTypes.Description)
+            Dim sOrderParam As String = clsParamVar.GetValue(_typConnection, "IMPORT_TEMPLATE_FIELDS", ReturnTypes.ID, lNewID, ReturnTypes.TextField15)
 
             If lNewID > 0 And Not (lNewID = lCurrentValue) Then
                 Dim sSQL As String = ""

@@ -80,7 +80,7 @@ Public Class clsJournalPosting
 
                     ' Only journals of the JOURNAL_TYPE looked up here get BAS entries. Their SQL
                     ' and BAS save share one transaction unless the caller already owns one.
-                    If typJournal.JournalTypeID = clsParamVar.GetID(typConnection, "JOURNAL_TYPE", 19, ReturnTypes.ID, False) Then
+                    If typJournal.JournalTypeID = clsParamVar.GetID(typConnection, "JOURNAL_TYPE", 19, ReturnTypes.NumField1, False) Then
                         If Not bWithinTransaction Then
                             bTransactionStarted = typConnection.dbcConnector.BeginTransaction()
                         End If
@@ -442,7 +442,7 @@ ErrHandler:
                     sBASCategorySQL += "BEGIN " & vbNewLine
 
                     If bIsReverse = True Then
-                        lJnlStatusID = clsParamVar.GetID(typConnection, "JOURNAL_REVIEW_PROCESS_STATUS", 1, ReturnTypes.ID, False)
+                        lJnlStatusID = clsParamVar.GetID(typConnection, "JOURNAL_REVIEW_PROCESS_STATUS", 1, ReturnTypes.NumField1, False)
                     Else
                         ' A journal in the Correcting status moves to CorrectingPosted, and any
                         ' other journal moves to Posted.
@@ -531,7 +531,7 @@ ErrHandler:
                     typManualBASEntry.Description = typJournal.JournalDescription
                     typManualBASEntry.DocDate = typJournal.JournalDate
                     typManualBASEntry.DocNo = "Journal No. " & typJournal.JournalNo
-                    typManualBASEntry.DocTypeID = clsParamVar.GetID(typConnection, "BAS_DOCUMENT_TYPE", 0, ReturnTypes.ID, False)
+                    typManualBASEntry.DocTypeID = clsParamVar.GetID(typConnection, "BAS_DOCUMENT_TYPE", 0, ReturnTypes.NumField1, False)
                     typManualBASEntry.LastUpdated = Now
                     typManualBASEntry.RefCode = typJournal.JournalNo
                     typManualBASEntry.RefName = typJournal.JournalNo

@@ -37,8 +37,8 @@ Partial Public Class clsMFGJob
             Dim dtsGeneric As DataSet
             Dim sJobNumber As String = ""
             Dim JobStatus As Long = typMFG_Job.StatusID
-            Dim lCompletedStatusID As Long = clsParamVar.GetID(_typConnection, "MFG_JOB_STATUS", 6, ReturnTypes.ID, False)
-            Dim lForecastStatusID As Long = clsParamVar.GetID(_typConnection, "MFG_JOB_STATUS", 6, ReturnTypes.ID, False)
+            Dim lCompletedStatusID As Long = clsParamVar.GetID(_typConnection, "MFG_JOB_STATUS", 6, ReturnTypes.NumField1, False)
+            Dim lForecastStatusID As Long = clsParamVar.GetID(_typConnection, "MFG_JOB_STATUS", 6, ReturnTypes.NumField1, False)
             Dim clsRunNo As clsDefaultValueVar = New clsDefaultValueVar(typConnection, "MFG_JOB")
 
             If bWithinTxn = False Then
@@ -298,8 +298,8 @@ Partial Public Class clsMFGJob
             Dim dtsData As DataSet
             Dim sRunReference As String = ""
             Dim typMFG_Job As New cls_MFG_Job
-            Dim JobNewStatus As Long = clsParamVar.GetID(typConnection, "MFG_JOB_STATUS", 2, ReturnTypes.ID, False)
-            Dim lCancelledStatusID As Long = clsParamVar.GetID(typConnection, "MFG_JOB_STATUS", -1, ReturnTypes.ID, False)
+            Dim JobNewStatus As Long = clsParamVar.GetID(typConnection, "MFG_JOB_STATUS", 2, ReturnTypes.NumField1, False)
+            Dim lCancelledStatusID As Long = clsParamVar.GetID(typConnection, "MFG_JOB_STATUS", -1, ReturnTypes.NumField1, False)
 
             Dim bCreateAllLevels As Boolean = True
             Dim lWorkCentreID As Long = 0
@@ -580,7 +580,7 @@ Partial Public Class clsMFGJob
             typMFGJob = GetMFG_Job(lJobID, False, True)
             ' Only jobs whose status matches MFG_JOB_STATUS parameter 6 can be confirmed. Any
             ' other status shows a message and returns False.
-            If typMFGJob.StatusID <> clsParamVar.GetID(_typConnection, "MFG_JOB_STATUS", 6, ReturnTypes.ID, False) Then
+            If typMFGJob.StatusID <> clsParamVar.GetID(_typConnection, "MFG_JOB_STATUS", 6, ReturnTypes.NumField1, False) Then
                 _chlHandler.MLMsg_Handler("clsMFGJob_4", MsgBoxStyle.Exclamation)
                 Return False
             End If
@@ -606,7 +606,7 @@ Partial Public Class clsMFGJob
                     If bOK Then
                         ' The new status is MFG_JOB_STATUS parameter 2, the same one MakeProduct
                         ' gives new jobs.
-                        sSQL = GetSQL_UpdateStatus(typMFGJob.ID, clsParamVar.GetID(_typConnection, "MFG_JOB_STATUS", 2, ReturnTypes.ID, False))
+                        sSQL = GetSQL_UpdateStatus(typMFGJob.ID, clsParamVar.GetID(_typConnection, "MFG_JOB_STATUS", 2, ReturnTypes.NumField1, False))
                         bOK = .ExecTransaction(sSQL)
                     End If
 

@@ -541,7 +541,7 @@ Public Class clsManifestLine
         SetLineToNotified = False
         Try
             Dim lstCurrentLineStatus As New List(Of Long)
-            Dim lCurLineStatus As Long = clsParamVar.GetID(typConnection, "TRACKING_STATUS", 1, ReturnTypes.ID) 'Changed to New status, since this can come from barcode driver or mobile scan, and that import line can only be Not Covered 2 or 3
+            Dim lCurLineStatus As Long = clsParamVar.GetID(typConnection, "TRACKING_STATUS", 1, ReturnTypes.NumField1) 'Changed to New status, since this can come from barcode driver or mobile scan, and that import line can only be Not Covered 2 or 3
             lstCurrentLineStatus.Add(lCurLineStatus)
             lCurLineStatus = clsParamVar.GetID(typConnection, "TRACKING_STATUS", 15)
             lstCurrentLineStatus.Add(lCurLineStatus)
@@ -550,7 +550,7 @@ Public Class clsManifestLine
             'does NOT check line not delivered
             Dim sSQL As String = ""
             sSQL = " UPDATE [TMS_ManifestLine] SET " & vbCrLf
-            sSQL += "    [LineStatusID] = " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", 4, ReturnTypes.ID) & vbCrLf
+            sSQL += "    [LineStatusID] = " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", 4, ReturnTypes.NumField1) & vbCrLf
             sSQL += " ,LastMovementDate = GetDate() " & vbCrLf
             sSQL += " WHERE " & vbCrLf
             sSQL += "   [ID] IN(" & String.Join(Of Long)(",", lstManifestLineID) & ") " & vbCrLf

@@ -50,7 +50,7 @@ Public Class clsPOSGrid
 
                     ' ReferenceTypeID is not a POSGrid column. It is the parameter ID for the GRID
                     ' attribute reference, the same for every grid.
-                    Dim lAttributeReference As Long = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.ID, ePOSAttributeReference.GRID, False).ID
+                    Dim lAttributeReference As Long = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.NumField1, ePOSAttributeReference.GRID, False).ID
                     typPOSGrid.ReferenceTypeID = lAttributeReference
 
                     dtrRow = Nothing
@@ -94,7 +94,7 @@ Public Class clsPOSGrid
                         typPOSGrid.Description = dtrRow("Description").ToString
 
                         ' The lookup runs once per row and gives the same value for each row.
-                        Dim lAttributeReference As Long = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.ID, ePOSAttributeReference.GRID, False).ID
+                        Dim lAttributeReference As Long = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.NumField1, ePOSAttributeReference.GRID, False).ID
                         typPOSGrid.ReferenceTypeID = lAttributeReference
 
                         lstPOSGrids.Add(typPOSGrid)
@@ -180,7 +180,7 @@ Public Class clsPOSGrid
 
             ' ReferenceTypeID is looked up here rather than taken from the caller. The children
             ' inserted below always get the GRID reference type.
-            typPOSGrid.ReferenceTypeID = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.ID, ePOSAttributeReference.GRID, False).ID
+            typPOSGrid.ReferenceTypeID = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.NumField1, ePOSAttributeReference.GRID, False).ID
 
             For Each typAttribute As cls_POSAttribute In typPOSGrid.AttributeList
                 typAttribute.ReferenceID = typPOSGrid.ID

@@ -36,7 +36,7 @@ Public Class clsPOSGroup
                         typPOSGroup.Description = .Item("Description").ToString
 
                         ' Reference Type
-                        Dim lReferenceType As Long = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.ID, ePOSAttributeReference.POS_GROUP, False).ID
+                        Dim lReferenceType As Long = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.NumField1, ePOSAttributeReference.POS_GROUP, False).ID
                         typPOSGroup.ReferenceTypeID = lReferenceType
                     End With
                 End If
@@ -79,7 +79,7 @@ Public Class clsPOSGroup
                             .Description = drwDataRow.Item("Description").ToString
 
                             ' Reference Type
-                            Dim lReferenceType As Long = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.ID, ePOSAttributeReference.POS_GROUP, False).ID
+                            Dim lReferenceType As Long = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.NumField1, ePOSAttributeReference.POS_GROUP, False).ID
                             .ReferenceTypeID = lReferenceType
                         End With
 
@@ -175,7 +175,7 @@ Public Class clsPOSGroup
             typPOSGroup.ID = typConnection.dbcConnector.Identity
 
             ' Reference Type
-            typPOSGroup.ReferenceTypeID = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.ID, ePOSAttributeReference.POS_GROUP, False).ID
+            typPOSGroup.ReferenceTypeID = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.NumField1, ePOSAttributeReference.POS_GROUP, False).ID
 
             ' Attributes
             For Each typPOSAttributeClass As cls_POSAttribute In typPOSGroup.AttributeList

@@ -44,7 +44,7 @@ Public Class clsPOSLabel
 
                     ' Every populated label gets the same reference type, looked up again for each
                     ' call.
-                    typPOSLabel.ReferenceTypeID = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.ID, ePOSAttributeReference.Label, False).ID
+                    typPOSLabel.ReferenceTypeID = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.NumField1, ePOSAttributeReference.Label, False).ID
 
             End Select
         Catch ex As Exception
@@ -86,7 +86,7 @@ Public Class clsPOSLabel
                         typPOSLabel.Description = drw("Description").ToString
 
                         ' The parameter lookup runs once per row.
-                        typPOSLabel.ReferenceTypeID = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.ID, ePOSAttributeReference.Label, False).ID
+                        typPOSLabel.ReferenceTypeID = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.NumField1, ePOSAttributeReference.Label, False).ID
 
                         alstPOSLabels.Add(typPOSLabel)
                     Next drw
@@ -158,7 +158,7 @@ Public Class clsPOSLabel
             typPOSLabel.ID = typConnection.dbcConnector.Identity()
             ' ReferenceTypeID is not a column of POSLabel. It is the parameter ID that marks
             ' attribute and binding rows as belonging to a label.
-            typPOSLabel.ReferenceTypeID = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.ID, ePOSAttributeReference.Label, False).ID
+            typPOSLabel.ReferenceTypeID = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.NumField1, ePOSAttributeReference.Label, False).ID
 
             For Each typPOSAttribute As cls_POSAttribute In typPOSLabel.AttributeList
                 typPOSAttribute.ReferenceID = typPOSLabel.ID

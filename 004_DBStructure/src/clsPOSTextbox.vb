@@ -31,7 +31,7 @@ Public Class clsPOSTextbox
                         typPOSTextbox.Description = .Item("Description").ToString
                         ' ReferenceTypeID is not a column of this query. It is resolved from the
                         ' parameter table for the POSTextbox reference.
-                        typPOSTextbox.ReferenceTypeID = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.ID, ePOSAttributeReference.POSTextbox, False).ID
+                        typPOSTextbox.ReferenceTypeID = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.NumField1, ePOSAttributeReference.POSTextbox, False).ID
                     End With
                 End If
             Else
@@ -61,7 +61,7 @@ Public Class clsPOSTextbox
                             typPOSTextbox.POSGroupID = .Item("POSGroupID")
                             typPOSTextbox.Name = .Item("Name").ToString
                             typPOSTextbox.Description = .Item("Description").ToString
-                            typPOSTextbox.ReferenceTypeID = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.ID, ePOSAttributeReference.POSTextbox, False).ID
+                            typPOSTextbox.ReferenceTypeID = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.NumField1, ePOSAttributeReference.POSTextbox, False).ID
                         End With
                         colPOSTextboxes.Add(typPOSTextbox)
                     Next
@@ -110,7 +110,7 @@ Public Class clsPOSTextbox
             typPOSTextbox.ID = typConnection.dbcConnector.Identity
             ' The reference type is looked up, not taken from the caller, so children are always
             ' saved under the POSTextbox reference type.
-            typPOSTextbox.ReferenceTypeID = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.ID, ePOSAttributeReference.POSTextbox, False).ID
+            typPOSTextbox.ReferenceTypeID = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.NumField1, ePOSAttributeReference.POSTextbox, False).ID
             'Gravação dos atributos
             For Each typAttribute In typPOSTextbox.AttributeList
                 typAttribute.ReferenceID = typPOSTextbox.ID

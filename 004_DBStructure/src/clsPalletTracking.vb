@@ -133,7 +133,7 @@ Public Class clsPalletTracking
         Try
             Dim sSQL As String = ""
             ' Turns the enum into the stored reference type ID through the parameter lookup.
-            Dim lReferenceTypeID As Long = clsParamVar.GetID(typConnection, "PALLET_TRACK_REFERENCE_TYPE", CInt(eReferenceType), LANTAVIA.Enums.ReturnTypes.ID, False)
+            Dim lReferenceTypeID As Long = clsParamVar.GetID(typConnection, "PALLET_TRACK_REFERENCE_TYPE", CInt(eReferenceType), LANTAVIA.Enums.ReturnTypes.NumField1, False)
             ' Deleting first makes the list the complete new set, so an empty list leaves the
             ' document with no records.
             sSQL = "DELETE FROM WMS_PalletTracking WHERE ReferenceTypeID = " & CStr(lReferenceTypeID) & " AND ReferenceID = " & CStr(lDocumentID)

@@ -311,7 +311,7 @@ Public Class clsPreDeliveryConfirmation
                 Dim bSilent As Boolean = False
                 Dim bContinueWithoutSaving As Boolean = False
 
-                typLock_Manifest = clsRecordLock.Populate(clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", eRecordLockType.Manifest, ReturnTypes.ID, False), typTMS_PreDeliveryConfirmation.ManifestID, typConnection, "")
+                typLock_Manifest = clsRecordLock.Populate(clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", eRecordLockType.Manifest, ReturnTypes.NumField1, False), typTMS_PreDeliveryConfirmation.ManifestID, typConnection, "")
                 ' CheckLock must return False, meaning the manifest is not locked. True or an
                 ' error both stop here before anything is changed.
                 If clsRecordLock.CheckLock(typLock_Manifest, bTryNoLock, typConnection, sLockCheckMessage, sLockCheckDetails, bSilent, bContinueWithoutSaving, 0) <> TrueFalseErrorType.False Then
@@ -329,9 +329,9 @@ Public Class clsPreDeliveryConfirmation
             End If
 
             Dim oTracking As New clsTrackingParams(typConnection)
-            Dim lRecordLockType_Cons As Long = clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", eRecordLockType.Consignment, ReturnTypes.ID, False)
-            Dim lRecordLockType_CustOrder As Long = clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", eRecordLockType.CustomerOrder, ReturnTypes.ID, False)
-            Dim lRecordLockType_StockOrder As Long = clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", eRecordLockType.StockOrder, ReturnTypes.ID, False)
+            Dim lRecordLockType_Cons As Long = clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", eRecordLockType.Consignment, ReturnTypes.NumField1, False)
+            Dim lRecordLockType_CustOrder As Long = clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", eRecordLockType.CustomerOrder, ReturnTypes.NumField1, False)
+            Dim lRecordLockType_StockOrder As Long = clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", eRecordLockType.StockOrder, ReturnTypes.NumField1, False)
             Dim sLockMessage As String = ""
             Dim sDeleteLockMessage As String = ""
             Dim sTableName As String = ""
@@ -1101,7 +1101,7 @@ Public Class clsPreDeliveryConfirmation
                 For Each rowTMS_PreDeliveryConfirmationLine As DataRowView In dtView
 
                     oPreDeliveryConfirmationLine = New cls_TMS_PreDeliveryConfirmationLine
-                    oPreDeliveryConfirmationLine.ConfirmResultID = clsParamVar.GetID(typConnection, "PREDELIVERY_CONFIRM_RESULT", enumResult.Pending, ReturnTypes.ID, False)
+                    oPreDeliveryConfirmationLine.ConfirmResultID = clsParamVar.GetID(typConnection, "PREDELIVERY_CONFIRM_RESULT", enumResult.Pending, ReturnTypes.NumField1, False)
                     With oPreDeliveryConfirmationLine
                         ' Nothing here is the default Date, year 1, which
                         ' RemoveInvalidFromManifest treats as having no confirmed date.
@@ -1134,7 +1134,7 @@ Public Class clsPreDeliveryConfirmation
                 ' the change is saved through UpdateTMS_PreDeliveryConfirmation, which also
                 ' prepends order instructions according to the client preferences.
                 For Each line As cls_TMS_PreDeliveryConfirmationLine In oPreDeliveryConfirmation.Lines
-                    line.ConfirmResultID = clsParamVar.GetID(typConnection, "PREDELIVERY_CONFIRM_RESULT", enumResult.Email_Sent, ReturnTypes.ID, False)
+                    line.ConfirmResultID = clsParamVar.GetID(typConnection, "PREDELIVERY_CONFIRM_RESULT", enumResult.Email_Sent, ReturnTypes.NumField1, False)
                     line.ConfirmedDeliveryDate = Nothing
                     line._eResult = enumResult.Email_Sent
                 Next
@@ -1202,7 +1202,7 @@ Public Class clsPreDeliveryConfirmation
 
             If Not bInfoMessagesOnly Then msgStyle = MsgBoxStyle.Exclamation
 
-            Dim lSMSTemplateTypeID As Long = clsParamVar.GetID(typConnection, "EXPORT_MAILING_TYPE", EnumEmailAndExportType.PreDeliveryConfirmation, ReturnTypes.ID, False)
+            Dim lSMSTemplateTypeID As Long = clsParamVar.GetID(typConnection, "EXPORT_MAILING_TYPE", EnumEmailAndExportType.PreDeliveryConfirmation, ReturnTypes.NumField1, False)
             Dim SMSTemplate As cls_SMSTemplate = clsSMSTemplate.GetSMSTemplate("WHERE TemplateForID = " & lSMSTemplateTypeID, typConnection)
             If SMSTemplate.ID = 0 Then
                 typConnection.chlHandler.MLMsg_Handler("EmailTemplate_52", msgStyle, New String() {})
@@ -1246,7 +1246,7 @@ Public Class clsPreDeliveryConfirmation
             ' The INNER JOIN limits the search to headers with a Complete line.
             ' GetTMS_PreDeliveryConfirmation then loads all lines of that header, so each one is
             ' checked again below.
-            sSQLString &= "       AND PLINE.ConfirmResultID = " & clsParamVar.GetID(typConnection, "PREDELIVERY_CONFIRM_RESULT", enumResult.Complete, ReturnTypes.ID, False) & vbNewLine
+            sSQLString &= "       AND PLINE.ConfirmResultID = " & clsParamVar.GetID(typConnection, "PREDELIVERY_CONFIRM_RESULT", enumResult.Complete, ReturnTypes.NumField1, False) & vbNewLine
             sSQLString &= " WHERE ManifestID = " & typTMS_PreDeliveryConfirmation.ManifestID & vbNewLine
             sSQLString &= " AND SenderReceiverID = " & typTMS_PreDeliveryConfirmation.SenderReceiverID & vbNewLine
             typPreDeliveryConfirmation = GetTMS_PreDeliveryConfirmation(sSQLString, typConnection)

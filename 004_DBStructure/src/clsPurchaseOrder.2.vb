@@ -245,7 +245,7 @@ Partial Public Class clsPurchaseOrder
 
             ' Transfer orders also get their stock transfer adjustments, but only when everything
             ' before succeeded.
-            If bSuccess And typPurchaseOrder.OrderTypeID = clsParamVar.GetID(typConnection, "PURCHASE_ORDER_TYPE", ePurchaseOrderType.StockTransfer, ReturnTypes.ID, False) Then
+            If bSuccess And typPurchaseOrder.OrderTypeID = clsParamVar.GetID(typConnection, "PURCHASE_ORDER_TYPE", ePurchaseOrderType.StockTransfer, ReturnTypes.NumField1, False) Then
                 bSuccess = clsPurchaseOrderLine.CreateStockTransferAdjustTransactions(typPurchaseOrder, typConnection, False, True)
             End If
 

@@ -162,11 +162,11 @@ Public Class clsSMSLog
            Try
                Dim typSMSLog As New LANTAVIA.Entities.cls_SMSLog
 
-               Dim lExportType As Long = clsParamVar.GetID(typConnection, "EXPORT_MAILING_TYPE", eExportType, ReturnTypes.ID, False)
+               Dim lExportType As Long = clsParamVar.GetID(typConnection, "EXPORT_MAILING_TYPE", eExportType, ReturnTypes.NumField1, False)
 
                typSMSLog.DocumentTypeID = lExportType
                typSMSLog.DocumentID = lReferenceID
-               typSMSLog.StatusID = clsParamVar.GetID(typConnection, "EMAILLOG_STATUS", EnumEmailLogDetailStatus.Unread, ReturnTypes.ID, False)
+               typSMSLog.StatusID = clsParamVar.GetID(typConnection, "EMAILLOG_STATUS", EnumEmailLogDetailStatus.Unread, ReturnTypes.NumField1, False)
                typSMSLog.LastUpdated = Now
                typSMSLog.CreateByID = typConnection.chlHandler.UserID
                typSMSLog.CreateDate = Now
@@ -332,7 +332,7 @@ Public Class clsSMSLog
                strSQL &= " BEGIN " & vbCrLf
                strSQL &= "       INSERT INTO SMSLog(DocumentTypeID, DocumentID, DocumentNo, StatusID, LastUpdated, LastUserID, CreateByID, CreateDate)" & vbCrLf
                ' The Unread status ID is looked up once, when the SQL is built, not when it runs.
-               strSQL &= "       SELECT P_ExportType.ID, EmailLogLines.RefID, EmailLogLines.RefNo, " & clsParamVar.GetID(typConnection, "EMAILLOG_STATUS", EnumEmailLogDetailStatus.Unread, ReturnTypes.ID, False)
+               strSQL &= "       SELECT P_ExportType.ID, EmailLogLines.RefID, EmailLogLines.RefNo, " & clsParamVar.GetID(typConnection, "EMAILLOG_STATUS", EnumEmailLogDetailStatus.Unread, ReturnTypes.NumField1, False)
                strSQL &= ", GetDate(), " & typConnection.chlHandler.UserID & ", " & typConnection.chlHandler.UserID & ", GetDate() " & vbCrLf
                strSQL &= "       FROM EmailLogHeader " & vbCrLf
                strSQL &= "       INNER JOIN EmailLogLines ON EmailLogLines.HeaderID = EmailLogHeader.ID " & vbCrLf

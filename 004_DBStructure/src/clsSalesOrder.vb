@@ -90,7 +90,7 @@ Partial Public Class clsSalesOrder
                         ' deposits allocated before the receipt is built. That step runs in its
                         ' own ExecTransaction call, ahead of the receipt.
                         If ds.Tables(0).Rows(0).Item("StatusID") = clsParamVar.GetID(typConnection,
-                                                                      "INVOICE_STATUS", 0, ReturnTypes.ID, False) Then
+                                                                      "INVOICE_STATUS", 0, ReturnTypes.NumField1, False) Then
                             'the invoice needs to be committed before a cash allocation can take place
                             Dim typInvoiceUpdate As cls_InvoiceUpdate
                             typInvoiceUpdate = clsInvoiceUpdate.GetInvoiceUpdateFromInvoice(typSalesOrder.InvoiceID, typConnection, Nothing, False)
@@ -109,7 +109,7 @@ Partial Public Class clsSalesOrder
                         End If
 
                         Dim typTransaction As cls_DebtorTransaction
-                        typTransaction = clsDebtorTransaction.GetDebtorTransaction(clsParamVar.GetID(typConnection, "DOCUMENT_REF_TYPE", 1, ReturnTypes.ID, False), typSalesOrder.InvoiceID,
+                        typTransaction = clsDebtorTransaction.GetDebtorTransaction(clsParamVar.GetID(typConnection, "DOCUMENT_REF_TYPE", 1, ReturnTypes.NumField1, False), typSalesOrder.InvoiceID,
                                                                                    typSalesOrder.DepositDetails.ReceiptDate, typConnection)
                         Dim dtDueDate As Date = typTransaction.DueDate
                         Dim decClosingBal As Decimal = typTransaction.ClosingBalanceAmount
@@ -118,7 +118,7 @@ Partial Public Class clsSalesOrder
                         typSalesOrder.DepositDetails.Details = New cls_FMS_CashReceiptsLines() {New cls_FMS_CashReceiptsLines}
                         typSalesOrder.DepositDetails.Details(0).DocRefID = typSalesOrder.InvoiceID
                         typSalesOrder.DepositDetails.Details(0).DocRefTypeID =
-                           clsParamVar.GetID(typConnection, "DOCUMENT_REF_TYPE", 1, ReturnTypes.ID, False)
+                           clsParamVar.GetID(typConnection, "DOCUMENT_REF_TYPE", 1, ReturnTypes.NumField1, False)
                         typSalesOrder.DepositDetails.Details(0).AmountPaid = typSalesOrder.DepositDetails.TotalAmount
 
                         ' do not book this to the document

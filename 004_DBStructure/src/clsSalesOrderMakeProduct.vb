@@ -700,7 +700,7 @@ Public Class clsSalesOrderMakeProduct
             Dim dvDetails As DataView
             Dim lStatusID As Long
 
-            lStatusID = clsParamVar.GetID(typConnection, "MASTER_BATCH_STATUS", -1, ReturnTypes.ID, False)
+            lStatusID = clsParamVar.GetID(typConnection, "MASTER_BATCH_STATUS", -1, ReturnTypes.NumField1, False)
 
             ' Reset before the query so values from an earlier lookup on the same record never
             ' carry over. MFGJobID is zeroed because this record now describes a batch, not a job.
@@ -758,7 +758,7 @@ Public Class clsSalesOrderMakeProduct
             Dim dvDetails As DataView
             Dim lStatusID As Long
 
-            lStatusID = clsParamVar.GetID(typConnection, "MFG_JOB_STATUS", -1, ReturnTypes.ID, False)
+            lStatusID = clsParamVar.GetID(typConnection, "MFG_JOB_STATUS", -1, ReturnTypes.NumField1, False)
 
             ' Reset before the query so values from an earlier lookup never carry over.
             ' MasterBatchID is zeroed because this record now describes a job, not a batch.

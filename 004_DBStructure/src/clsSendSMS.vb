@@ -208,7 +208,7 @@ Public Class clsSendSMS
                 End If
             Else
                 'EXPORT_MAILING_TYPE TextField21 - allows a query to be selected to return a table of TelephoneNo
-                lngRecipientQueryID = Convert.ToInt64(clsParamVar.GetNumericValue(typConnection, "EXPORT_MAILING_TYPE", ReturnTypes.ID, lDocumentTypeID, ReturnTypes.ID, False, False))
+                lngRecipientQueryID = Convert.ToInt64(clsParamVar.GetNumericValue(typConnection, "EXPORT_MAILING_TYPE", ReturnTypes.ID, lDocumentTypeID, ReturnTypes.TextField21, False, False))
 
                 If lngRecipientQueryID = 0 Then
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, "Unable to determine receivers, please configure export_mailing_type with a receiver SQL", MsgBoxStyle.Critical)

@@ -345,10 +345,10 @@ Partial Public Class clsServerQueue
         Dim sbSQL As New StringBuilder
         Try
 
-            Dim lPhysicalStatusStarted As Long = clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.Started, ReturnTypes.ID, False)
-            Dim lPhysicalStatusCompleted As Long = clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.Completed, ReturnTypes.ID, False)
-            Dim lPickBinTypeID As Long = clsParamVar.GetID(typConnection, "WMS_BIN_LOCATION_TYPE", BinLocationType.PickingArea, ReturnTypes.ID, False)
-            Dim lPutAwayBinTypeID As Long = clsParamVar.GetID(typConnection, "WMS_BIN_LOCATION_TYPE", BinLocationType.PutawayArea, ReturnTypes.ID, False)
+            Dim lPhysicalStatusStarted As Long = clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.Started, ReturnTypes.NumField1, False)
+            Dim lPhysicalStatusCompleted As Long = clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.Completed, ReturnTypes.NumField1, False)
+            Dim lPickBinTypeID As Long = clsParamVar.GetID(typConnection, "WMS_BIN_LOCATION_TYPE", BinLocationType.PickingArea, ReturnTypes.NumField1, False)
+            Dim lPutAwayBinTypeID As Long = clsParamVar.GetID(typConnection, "WMS_BIN_LOCATION_TYPE", BinLocationType.PutawayArea, ReturnTypes.NumField1, False)
 
             ' TOP 1 ordered by receipt date, so the oldest received stock is taken first.
             sbSQL.AppendLine("SELECT TOP 1 WMS_ProdWHBatchBin.* FROM WMS_ProdWHBatchBin")

@@ -122,10 +122,10 @@ Partial Public Class clsServerQueue
             ' The physical status depends on whether delivery is required.
             If typCustomerOrder.DeliveryRequired = YesNoType.Yes Then
                 'despatch flag set / trace state
-                typCustomerOrder.OperationalStatusID = clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", 9, ReturnTypes.ID, False)
+                typCustomerOrder.OperationalStatusID = clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", 9, ReturnTypes.NumField1, False)
             Else
                 'despatch flag set / trace state
-                typCustomerOrder.OperationalStatusID = clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", 6, ReturnTypes.ID, False)
+                typCustomerOrder.OperationalStatusID = clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", 6, ReturnTypes.NumField1, False)
             End If
             For Each typCustLine As cls_CustomerOrderLine In typCustomerOrder.CustomerOrderLines
                 ' At least one line must have shipped quantity, or the order is not saved.

@@ -287,7 +287,7 @@ Partial Public Class clsServerQueue
                     Return False
             End Select
             ' The lock type is looked up once and then reused for every order.
-            enmReturnParamID = clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", eRecordLockType.CustomerOrder, ReturnTypes.ID, False)
+            enmReturnParamID = clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", eRecordLockType.CustomerOrder, ReturnTypes.NumField1, False)
 
             'Loop through the List of CustomerOrders returned by the query
             For Each Row As DataRow In dtsCustomerOrders.Tables(0).Rows

@@ -342,7 +342,7 @@ Partial Public Class clsStockOrder
     ''' </summary>
     Public Function StatusQuantity(typStockOrder As cls_StockOrder, typConnection As LANTAVIA.Interfaces.IConnectionVars, Optional lLineIndex As Integer = -1) As String
         Try
-            If typStockOrder.StatusID = clsParamVar.GetID(typConnection, "STOCK_ORDER_STATUS", 2, ReturnTypes.ID, False) Then Return "QtyReceived"
+            If typStockOrder.StatusID = clsParamVar.GetID(typConnection, "STOCK_ORDER_STATUS", 2, ReturnTypes.NumField1, False) Then Return "QtyReceived"
             If lLineIndex >= 0 AndAlso typStockOrder.StockOrderLines IsNot Nothing AndAlso lLineIndex < typStockOrder.StockOrderLines.Length AndAlso
                typStockOrder.StockOrderLines(lLineIndex).QtyReceived > 0 Then Return "QtyReceived"
         Catch ex As Exception
@@ -411,8 +411,8 @@ Partial Public Class clsStockOrder
             End If
             htParameters("@ID") = typStockOrder.ID
             htParameters("@BackOrderNo") = CStr(iNext).PadLeft(Math.Max(2, typStockOrder.BackOrderNo.Length), "0"c)
-            htParameters("@StatusID") = clsParamVar.GetID(typConnection, "STOCK_ORDER_STATUS", 1, ReturnTypes.ID, False)
-            htParameters("@FinancialStatusID") = clsParamVar.GetID(typConnection, "STOCK_ORDER_FIN_STATUS", 1, ReturnTypes.ID, False)
+            htParameters("@StatusID") = clsParamVar.GetID(typConnection, "STOCK_ORDER_STATUS", 1, ReturnTypes.NumField1, False)
+            htParameters("@FinancialStatusID") = clsParamVar.GetID(typConnection, "STOCK_ORDER_FIN_STATUS", 1, ReturnTypes.NumField1, False)
             Dim sColumns As String = "[" & String.Join("], [", _sBackOrderColumns) & "]"
             Dim sSQL As String = " INSERT INTO [StockOrder] (" & sColumns & ", [BackOrderNo], [StatusID], [FinancialStatusID], [ReceiptedByID], [ReceiptNotes], [DeliveryDocketNo], " &
                                  " [SubTotal], [TotalExtraCharges], [Tax], [TotalAmount], [ConsignmentID], [DateEntered], [LastUpdated]) " &
@@ -636,8 +636,8 @@ Partial Public Class clsStockOrder
                 Dim dtsReceived As DataSet = typConnection.dbcConnector.GetDataSet("SELECT TOP 1 [ID] FROM [StockOrderLine] WHERE [StockOrderID] = @ID AND [QtyReceived] <> 0", "Table", htParameters)
                 If typConnection.dbcConnector.DatasetIsEmpty(dtsReceived) <> TrueFalseErrorType.True Then Return False
             End If
-            If _lCancelledOpStatusID = 0 Then _lCancelledOpStatusID = clsParamVar.GetID(typConnection, "STOCK_ORDER_STATUS", eStockOrderStatus.Cancelled, ReturnTypes.ID, False)
-            If _lCancelledFinStatusID = 0 Then _lCancelledFinStatusID = clsParamVar.GetID(typConnection, "STOCK_ORDER_FIN_STATUS", eStockOrderFinStatus.Cancelled, ReturnTypes.ID, False)
+            If _lCancelledOpStatusID = 0 Then _lCancelledOpStatusID = clsParamVar.GetID(typConnection, "STOCK_ORDER_STATUS", eStockOrderStatus.Cancelled, ReturnTypes.NumField1, False)
+            If _lCancelledFinStatusID = 0 Then _lCancelledFinStatusID = clsParamVar.GetID(typConnection, "STOCK_ORDER_FIN_STATUS", eStockOrderFinStatus.Cancelled, ReturnTypes.NumField1, False)
             htParameters("@StatusID") = _lCancelledOpStatusID
             htParameters("@FinancialStatusID") = _lCancelledFinStatusID
             If Not bWithinTxn Then typConnection.dbcConnector.BeginTransaction()
@@ -716,13 +716,13 @@ Partial Public Class clsStockOrder
             ' A pickup consignment is created only when pickup is required and the status is
             ' neither of the two STOCK_ORDER_STATUS entries looked up here.
             If bSave And typStockOrder.RequiresPickup = YesNoType.Yes AndAlso
-            (typStockOrder.StatusID <> clsParamVar.GetID(typConnection, "STOCK_ORDER_STATUS", 5, ReturnTypes.ID, False) And typStockOrder.StatusID <> clsParamVar.GetID(typConnection, "STOCK_ORDER_STATUS", 6, ReturnTypes.ID, False)) Then
+            (typStockOrder.StatusID <> clsParamVar.GetID(typConnection, "STOCK_ORDER_STATUS", 5, ReturnTypes.NumField1, False) And typStockOrder.StatusID <> clsParamVar.GetID(typConnection, "STOCK_ORDER_STATUS", 6, ReturnTypes.NumField1, False)) Then
                 bSave = CreateConsignment(typStockOrder, typConnection)
             End If
 
             ' Import exceptions are cleared for every status except the entry looked up here, so
             ' an order left at that status keeps its exceptions.
-            If bSave And typStockOrder.StatusID <> clsParamVar.GetID(typConnection, "STOCK_ORDER_STATUS", 5, ReturnTypes.ID, False) Then
+            If bSave And typStockOrder.StatusID <> clsParamVar.GetID(typConnection, "STOCK_ORDER_STATUS", 5, ReturnTypes.NumField1, False) Then
                 sSQL = clsStockOrderImportException.GetSQL_ClearAllExceptions(typStockOrder.ID, typConnection)
                 bSave = typConnection.dbcConnector.ExecTransaction(sSQL)
             End If

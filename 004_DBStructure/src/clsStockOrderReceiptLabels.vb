@@ -144,7 +144,7 @@ Public Class clsStockOrderReceiptLabels
             sSQL &= "           AND StorageUOM.ProductID = PR.ID "
             ' Either the product's own storage UOM is used, or the alternative UOM with the
             ' largest ConversionQty, which gives the fewest labels.
-            If lDefaultStorageUOM = clsParamVar.GetID(typConnection, "YESNO", 1, ReturnTypes.ID, False) Then
+            If lDefaultStorageUOM = clsParamVar.GetID(typConnection, "YESNO", 1, ReturnTypes.NumField1, False) Then
                 sSQL &= "       AND StorageUOM.UOMID = PR.Storage_UOMID " & vbNewLine
             Else
                 sSQL &= "       AND StorageUOM.UOMID = (SELECT TOP 1 UOMID " & vbNewLine
@@ -203,7 +203,7 @@ Public Class clsStockOrderReceiptLabels
             Dim j As Integer
             Dim sLabel As String = ""
             Dim typLabelDetails As LabelDetails
-            Dim lReceiptedID As Long = clsParamVar.GetID(typConnection, "STOCK_ORDER_STATUS", 2, ReturnTypes.ID, False)
+            Dim lReceiptedID As Long = clsParamVar.GetID(typConnection, "STOCK_ORDER_STATUS", 2, ReturnTypes.NumField1, False)
 
             ' The template is chosen from the first row's status only, so the whole set is treated
             ' as one order. An empty table throws here, and Print returns False.
@@ -428,7 +428,7 @@ Public Class clsStockOrderReceiptLabels
 
             If typProductTraceabilityRule.UseByDateEnterable Then
                 If typLabelDetails.UseByDate.Year > 1 Then
-                    lCode = clsParamVar.GetID(typConnection, "LANTAVIA_FIELD", 3, ReturnTypes.ID, False)
+                    lCode = clsParamVar.GetID(typConnection, "LANTAVIA_FIELD", 3, ReturnTypes.NumField1, False)
                     strPrefix = clsParamVar.GetValue(typConnection, "GS1_PREFIX", ReturnTypes.FlagField1, lCode, ReturnTypes.NumField1, False, False)
                     If strPrefix <> "" Then
                         ' yyMMdd gives six digits, for example 5 March 2025 becomes 250305.
@@ -438,7 +438,7 @@ Public Class clsStockOrderReceiptLabels
             End If
             If typProductTraceabilityRule.ManufactureDateEnterable Then
                 If typLabelDetails.MfgDate.Year > 1 Then
-                    lCode = clsParamVar.GetID(typConnection, "LANTAVIA_FIELD", 7, ReturnTypes.ID, False)
+                    lCode = clsParamVar.GetID(typConnection, "LANTAVIA_FIELD", 7, ReturnTypes.NumField1, False)
                     strPrefix = clsParamVar.GetValue(typConnection, "GS1_PREFIX", ReturnTypes.FlagField1, lCode, ReturnTypes.NumField1, False, False)
                     If strPrefix <> "" Then
                         sBatch &= strPrefix & typLabelDetails.MfgDate.ToString("yyMMdd")
@@ -449,7 +449,7 @@ Public Class clsStockOrderReceiptLabels
             ' after it, so it stays last.
             If typProductTraceabilityRule.BatchSerialEnterable Then
                 If typLabelDetails.Batch <> "" AndAlso typLabelDetails.BatchDataExists Then
-                    lCode = clsParamVar.GetID(typConnection, "LANTAVIA_FIELD", 2, ReturnTypes.ID, False)
+                    lCode = clsParamVar.GetID(typConnection, "LANTAVIA_FIELD", 2, ReturnTypes.NumField1, False)
                     strPrefix = clsParamVar.GetValue(typConnection, "GS1_PREFIX", ReturnTypes.FlagField1, lCode, ReturnTypes.NumField1, False, False)
                     If strPrefix <> "" Then
                         ' The batch is cut to at most 30 characters.
@@ -524,7 +524,7 @@ Public Class clsStockOrderReceiptLabels
             Dim rowLineNo As DataRow
 
             Dim dfvSTOR_ORDER As New clsDefaultValueVar(typConnection, "STOCK_ORDER")
-            Dim lOrderStatusReceipted As Long = clsParamVar.GetID(typConnection, "STOCK_ORDER_STATUS", 2, ReturnTypes.ID, False)
+            Dim lOrderStatusReceipted As Long = clsParamVar.GetID(typConnection, "STOCK_ORDER_STATUS", 2, ReturnTypes.NumField1, False)
             Dim lDefaultStorageUOM As Long = dfvSTOR_ORDER.GetValue_DefaultValue("LABEL_STORAGE_UOM")
 
             sSQL = "SELECT TOP 1 StockOrderLine.ID AS LineID, StockOrder.ID AS StockOrderID, ReceiptDate "
@@ -548,7 +548,7 @@ Public Class clsStockOrderReceiptLabels
             sSQL &= " INNER JOIN StockOrderLine ON StockOrderLine.StockOrderID = StockOrder.ID "
             sSQL &= " AND StockOrderLine.ProductID = " & typProdWHBatchBin.ProductID
             sSQL &= " AND StockOrder.WarehouseID = " & typProdWHBatchBin.WarehouseID
-            sSQL &= " AND StockOrder.StatusID = " & clsParamVar.GetID(typConnection, "STOCK_ORDER_STATUS", 2, ReturnTypes.ID, False)
+            sSQL &= " AND StockOrder.StatusID = " & clsParamVar.GetID(typConnection, "STOCK_ORDER_STATUS", 2, ReturnTypes.NumField1, False)
             sSQL &= " INNER JOIN StockOrderBatchDetail AS StockOrderBatch ON StockOrderBatch.StockOrderLineID = StockOrderLine.ID  "
             sSQL &= " AND StockOrderBatch.SerialBatch = " & typConnection.dbcConnector.Str2SQL(typProdWHBatchBin.Serial_Batch)
             ' NULL never equals NULL in SQL, so both sides map missing dates to the same

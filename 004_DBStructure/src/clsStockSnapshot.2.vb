@@ -74,8 +74,8 @@ Partial Public Class clsStockSnapshot
             If typStoragePrefs.GetValue_DefaultValue("CHARGE_PALLET_SPACES_BY_DIMENSIONS") = clsYesNoVar.Yes(typConnection) Then
                 ' When pallet spaces are charged by dimensions, products stored in the UOM of type
                 ' 10 are checked against the pallet conversion instead of their own storage unit.
-                lTypeID = clsParamVar.GetID(typConnection, "UNIT_OF_MEASURE", clsParamVar.GetID(typConnection, "UOM_TYPE", 10, ReturnTypes.ID, False), ReturnTypes.ID, False)
-                lDefaultStorageUOM = clsParamVar.GetID(typConnection, "UNIT_OF_MEASURE", clsParamVar.GetID(typConnection, "UOM_TYPE", 1, ReturnTypes.ID, False), ReturnTypes.ID, False) '1 PALLET
+                lTypeID = clsParamVar.GetID(typConnection, "UNIT_OF_MEASURE", clsParamVar.GetID(typConnection, "UOM_TYPE", 10, ReturnTypes.NumField1, False), ReturnTypes.NumField1, False)
+                lDefaultStorageUOM = clsParamVar.GetID(typConnection, "UNIT_OF_MEASURE", clsParamVar.GetID(typConnection, "UOM_TYPE", 1, ReturnTypes.NumField1, False), ReturnTypes.NumField1, False) '1 PALLET
                 strSQL &= " LEFT JOIN ProdAltUOM ON ProdAltUOM.ProductID = Product.ID AND ProdAltUOM.UOMID = " & _
                                             "CASE WHEN Product.Storage_UOMID = " & lTypeID & " THEN " & lDefaultStorageUOM & " ELSE Product.Storage_UOMID END" & vbNewLine
             Else
@@ -170,7 +170,7 @@ Partial Public Class clsStockSnapshot
             ' runs. 0 means it has not been looked up yet; once found, this method does not look
             ' it up again.
             If _lPalletUOMID = 0 Then
-                Dim lTypeID As Long = clsParamVar.GetID(typConnection, "UOM_TYPE", 1, ReturnTypes.ID, False) '1 PALLET
+                Dim lTypeID As Long = clsParamVar.GetID(typConnection, "UOM_TYPE", 1, ReturnTypes.NumField1, False) '1 PALLET
                 _lPalletUOMID = typConnection.prmParameters.GetParamID("UNIT_OF_MEASURE", SearchParam_Types.ID, lTypeID, SearchParam_SortByTypes.ID)
                 If _lPalletUOMID = 0 Then
                     RaiseEvent ShowErrorMessage(Me, New ShowErrorMessageArgs("clsStockSnapshot_2", New String() {typPrincipal.Customer.DebtorNo})) ' Unable to load retrieve unit name 'PALLET' from parameters for Principal no. [1]

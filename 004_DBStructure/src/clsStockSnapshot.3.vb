@@ -58,7 +58,7 @@ Partial Public Class clsStockSnapshot
             ' QtyShipped. Both are converted to the storage UOM by going through the order line's
             ' UOM. Example: 10 units at ConversionQty 12 with a storage UOM of ConversionQty 48
             ' gives 120 / 48 = 2.5. With no storage UOM row, the divisor is 1.
-            strSQL.AppendLine("     , SUM(CASE WHEN CustomerOrder.OperationalStatusID = " & GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", 2, ReturnTypes.ID, False) & " THEN ")
+            strSQL.AppendLine("     , SUM(CASE WHEN CustomerOrder.OperationalStatusID = " & GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", 2, ReturnTypes.NumField1, False) & " THEN ")
             strSQL.AppendLine("         ROUND((CustomerOrderLine.QtyOrdered * ProdAltUOM.ConversionQty) / ISNULL(StorageUOM.ConversionQty, 1), 6) ")
             strSQL.AppendLine("     ELSE ")
             strSQL.AppendLine("         ROUND((CustomerOrderLine.QtyShipped * ProdAltUOM.ConversionQty) / ISNULL(StorageUOM.ConversionQty, 1), 6) ")
@@ -82,10 +82,10 @@ Partial Public Class clsStockSnapshot
             strSQL.AppendLine("WHERE CustomerOrder.PrincipalID = " & typPrincipal.ID)
             strSQL.AppendLine("AND CustomerOrder.WarehouseID = " & lWarehouseID)
             strSQL.AppendLine("AND CustomerOrder.DestinationID > 0  ")
-            strSQL.Append("AND CustomerOrder.OperationalStatusID IN (" & GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", 2, ReturnTypes.ID, False))
-            strSQL.Append(", " & GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", 3, ReturnTypes.ID, False))
-            strSQL.Append(", " & GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", 4, ReturnTypes.ID, False))
-            strSQL.Append(", " & GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", 5, ReturnTypes.ID, False))
+            strSQL.Append("AND CustomerOrder.OperationalStatusID IN (" & GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", 2, ReturnTypes.NumField1, False))
+            strSQL.Append(", " & GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", 3, ReturnTypes.NumField1, False))
+            strSQL.Append(", " & GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", 4, ReturnTypes.NumField1, False))
+            strSQL.Append(", " & GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", 5, ReturnTypes.NumField1, False))
             strSQL.AppendLine(")")
             strSQL.Append("GROUP BY CustomerOrderLine.ProductID, Product.Storage_UOMID, Product.DGClassID, CustomerOrder.PrincipalID, Product.StorageProdGroupID, Product.ProductGroupID")
             strSQL.AppendLine(", ProdAltUOM.Volume, CustomerOrder.DestinationID")
@@ -254,7 +254,7 @@ Partial Public Class clsStockSnapshot
             sSQL += " WHERE WMS_StockTransaction.PrincipalID = " & typPrincipal.ID & vbNewLine
             ' A null DocumentDate fails this comparison, so such transactions are not copied.
             sSQL += " AND WMS_StockTransaction.DocumentDate < " & typConnection.dbcConnector.Date2SQL(dteLastWeek) & vbNewLine
-            sSQL += " AND WMS_BinLocation.BinTypeID <> " & GetID(typConnection, "WMS_BIN_LOCATION_TYPE", BinLocationType.LOADING_BAY, ReturnTypes.ID, False) 'Exluded transactions not supposed to be charged(Loading bay for now )
+            sSQL += " AND WMS_BinLocation.BinTypeID <> " & GetID(typConnection, "WMS_BIN_LOCATION_TYPE", BinLocationType.LOADING_BAY, ReturnTypes.NumField1, False) 'Exluded transactions not supposed to be charged(Loading bay for now )
             ' The latest GeneratedDate from another snapshot of this principal marks the cut-off.
             ' The warehouse condition sits inside this subquery but refers to the outer
             ' transaction, so it still filters transactions.

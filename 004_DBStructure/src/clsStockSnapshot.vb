@@ -103,7 +103,7 @@ Partial Public Class clsStockSnapshot
                     ' UOM, so their quantity is not divided twice and they are not summarised
                     ' twice.
                     If typStoragePrefs.GetValue_DefaultValue("CHARGE_PALLET_SPACES_BY_DIMENSIONS") = clsYesNoVar.Yes(typConnection) Then
-                        sSQL &= " AND Product.Storage_UOMID <> " & clsParamVar.GetID(typConnection, "UNIT_OF_MEASURE", clsParamVar.GetID(typConnection, "UOM_TYPE", eUOMType.Count, ReturnTypes.ID, False), ReturnTypes.ID, False)
+                        sSQL &= " AND Product.Storage_UOMID <> " & clsParamVar.GetID(typConnection, "UNIT_OF_MEASURE", clsParamVar.GetID(typConnection, "UOM_TYPE", eUOMType.Count, ReturnTypes.NumField1, False), ReturnTypes.NumField1, False)
                     End If
 
                     ' 201211 - Changed from DBConnection to TransactionConnect
@@ -152,7 +152,7 @@ Partial Public Class clsStockSnapshot
 
                         ' 20160223 - added to take into account exclusion of pallet spaces if principal charges by dimensions.
                         If typStoragePrefs.GetValue_DefaultValue("CHARGE_PALLET_SPACES_BY_DIMENSIONS") = clsYesNoVar.Yes(typConnection) Then
-                            sSQL &= "       AND Product.Storage_UOMID <> " & clsParamVar.GetID(typConnection, "UNIT_OF_MEASURE", clsParamVar.GetID(typConnection, "UOM_TYPE", eUOMType.Count, ReturnTypes.ID, False), ReturnTypes.ID, False) & vbNewLine
+                            sSQL &= "       AND Product.Storage_UOMID <> " & clsParamVar.GetID(typConnection, "UNIT_OF_MEASURE", clsParamVar.GetID(typConnection, "UOM_TYPE", eUOMType.Count, ReturnTypes.NumField1, False), ReturnTypes.NumField1, False) & vbNewLine
                         End If
 
                         ' 20111125 - added to allow charging per date
@@ -301,8 +301,8 @@ Partial Public Class clsStockSnapshot
 
         Try
 
-            lUOM_UnitsID = clsParamVar.GetID(typConnection, "UNIT_OF_MEASURE", clsParamVar.GetID(typConnection, "UOM_TYPE", eUOMType.Count, LANTAVIA.Enums.ReturnTypes.ID, False), LANTAVIA.Enums.ReturnTypes.ID, False)
-            lUOM_PalletsID = clsParamVar.GetID(typConnection, "UNIT_OF_MEASURE", clsParamVar.GetID(typConnection, "UOM_TYPE", eUOMType.Pallet, LANTAVIA.Enums.ReturnTypes.ID, False), LANTAVIA.Enums.ReturnTypes.ID, False)
+            lUOM_UnitsID = clsParamVar.GetID(typConnection, "UNIT_OF_MEASURE", clsParamVar.GetID(typConnection, "UOM_TYPE", eUOMType.Count, LANTAVIA.Enums.ReturnTypes.NumField1, False), LANTAVIA.Enums.ReturnTypes.NumField1, False)
+            lUOM_PalletsID = clsParamVar.GetID(typConnection, "UNIT_OF_MEASURE", clsParamVar.GetID(typConnection, "UOM_TYPE", eUOMType.Pallet, LANTAVIA.Enums.ReturnTypes.NumField1, False), LANTAVIA.Enums.ReturnTypes.NumField1, False)
 
             ' Eight rows are fetched so that seven can be listed and an eighth can show that more
             ' exist, as "...".
@@ -377,8 +377,8 @@ Partial Public Class clsStockSnapshot
             Dim lProdStorageUOM_ID As Long
             Dim typParam As cls_Param
 
-            lProdAltUOM_ID = clsParamVar.GetID(typConnection, "UNIT_OF_MEASURE", clsParamVar.GetID(typConnection, "UOM_TYPE", eUOMType.Pallet, LANTAVIA.Enums.ReturnTypes.ID, False), LANTAVIA.Enums.ReturnTypes.ID, False)
-            lProdStorageUOM_ID = clsParamVar.GetID(typConnection, "UNIT_OF_MEASURE", clsParamVar.GetID(typConnection, "UOM_TYPE", eUOMType.Count, LANTAVIA.Enums.ReturnTypes.ID, False), LANTAVIA.Enums.ReturnTypes.ID, False)
+            lProdAltUOM_ID = clsParamVar.GetID(typConnection, "UNIT_OF_MEASURE", clsParamVar.GetID(typConnection, "UOM_TYPE", eUOMType.Pallet, LANTAVIA.Enums.ReturnTypes.NumField1, False), LANTAVIA.Enums.ReturnTypes.NumField1, False)
+            lProdStorageUOM_ID = clsParamVar.GetID(typConnection, "UNIT_OF_MEASURE", clsParamVar.GetID(typConnection, "UOM_TYPE", eUOMType.Count, LANTAVIA.Enums.ReturnTypes.NumField1, False), LANTAVIA.Enums.ReturnTypes.NumField1, False)
             typParam = clsParamVar.GetClass(typConnection, "PALLET_SPACE_DIMENSIONS", LANTAVIA.Enums.ReturnTypes.NumField1, 1, False)
 
             ' 20120328 - Storage charge calculation should be done based on units, and not based on kgs measured items

@@ -73,10 +73,10 @@ Partial Public Class clsTMS_Manifest
             If typManifest Is Nothing Then
                 typManifest = GetTMS_Manifest(lManifestID, typConnection, True)
 
-                If Not typManifest.StatusID = clsParamVar.GetID(typConnection, "MANIFEST_STATUS", CInt(e_ManifestStatus.ManifestPlanned), ReturnTypes.ID, False) Then
+                If Not typManifest.StatusID = clsParamVar.GetID(typConnection, "MANIFEST_STATUS", CInt(e_ManifestStatus.ManifestPlanned), ReturnTypes.NumField1, False) Then
                     Return False
                 Else
-                    Select Case clsParamVar.GetEnum(typConnection, "MANIFEST_STATUS", typManifest.StatusID, ReturnTypes.ID, False)
+                    Select Case clsParamVar.GetEnum(typConnection, "MANIFEST_STATUS", typManifest.StatusID, ReturnTypes.NumField1, False)
                         Case -1,
                              e_ManifestStatus.ManifestInTransit,
                              e_ManifestStatus.ManifestCompleted,
@@ -138,7 +138,7 @@ Partial Public Class clsTMS_Manifest
                 sSQL = "DELETE FROM RecordLock WHERE RefTypeID = " & lRecordLockTypeID & " AND ReferenceID = " & lManifestID
                 typConnection.dbcConnector.ExecSQL(sSQL)
                 sSQL = "DELETE FROM RecordLock "
-                sSQL &= " WHERE RefTypeID = " & clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", CInt(eRecordLockType.ManifestFleet), ReturnTypes.ID, False)
+                sSQL &= " WHERE RefTypeID = " & clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", CInt(eRecordLockType.ManifestFleet), ReturnTypes.NumField1, False)
                 sSQL &= String.Format(" AND ReferenceID IN(SELECT FleetID FROM TMS_ManifestFleet WHERE ManifestID = {0})", lManifestID)
                 typConnection.dbcConnector.ExecSQL(sSQL)
 
@@ -172,7 +172,7 @@ Partial Public Class clsTMS_Manifest
                 sSQL &= " AND OtherLine.ID <> TMS_ManifestLine.ID "
             End If
             sSQL &= " WHERE TMS_ManifestLine.ManifestID = " & lManifestID
-            sSQL &= " AND TMS_ManifestLine.LineStatusID = " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", CInt(e_TrackingStatus.Proposed), ReturnTypes.ID, False)
+            sSQL &= " AND TMS_ManifestLine.LineStatusID = " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", CInt(e_TrackingStatus.Proposed), ReturnTypes.NumField1, False)
             If _typConsignmentDefaults.GetValue_DefaultValue("SHOW_DIRECT_AS_TWO_RECORDS") = clsYesNoVar.Yes(typConnection) Then
                 sSQL &= " AND OtherLine.ID IS NULL "
             End If
@@ -242,7 +242,7 @@ Partial Public Class clsTMS_Manifest
                 ' The start time and the In-Transit status are set on the object before the update
                 ' SQL is built, so both are written in the same statement.
                 typManifest.ActStartDateTime = Now
-                typManifest.StatusID = clsParamVar.GetID(typConnection, "MANIFEST_STATUS", CInt(e_ManifestStatus.ManifestInTransit), ReturnTypes.ID)
+                typManifest.StatusID = clsParamVar.GetID(typConnection, "MANIFEST_STATUS", CInt(e_ManifestStatus.ManifestInTransit), ReturnTypes.NumField1)
                 sSQL = GetSQL_Update_TMS_Manifest(typManifest, typConnection)
                 SetManifestToInTransit = typConnection.dbcConnector.ExecTransaction(sSQL)
             End If
@@ -255,7 +255,7 @@ Partial Public Class clsTMS_Manifest
                 ' Every vehicle attached to the manifest is set to On Road in the same
                 ' transaction.
                 lInTransitStatus = clsParamVar.GetID(typConnection, "VEHICLE_STATUS",
-                                               eFleetStatus.OnRoad, ReturnTypes.ID)
+                                               eFleetStatus.OnRoad, ReturnTypes.NumField1)
                 sSQL = " UPDATE [Fleet] "
                 sSQL &= " SET [FleetStatusID] = " & lInTransitStatus & vbNewLine
                 sSQL &= " FROM TMS_ManifestFleet "
@@ -376,7 +376,7 @@ Partial Public Class clsTMS_Manifest
         Try
 
             sSQL = "SELECT * FROM RecordLock "
-            sSQL &= " WHERE RefTypeID = " & clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", CInt(eRecordLockType.ManifestFleet), ReturnTypes.ID, False)
+            sSQL &= " WHERE RefTypeID = " & clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", CInt(eRecordLockType.ManifestFleet), ReturnTypes.NumField1, False)
             sSQL &= String.Format(" AND ReferenceID IN(SELECT FleetID FROM TMS_ManifestFleet WHERE ManifestID = {0})", lManifestID)
 
             datRecords = typConnection.dbcConnector.GetDataSet(sSQL)
@@ -442,7 +442,7 @@ Partial Public Class clsTMS_Manifest
         Dim sCurrentStatus As String
 
         Try
-            sCurrentStatus = clsParamVar.GetValue(typConnection, "MANIFEST_STATUS", ReturnTypes.ID, e_ManifestStatus.ManifestInTransit, ReturnTypes.Description, False,
+            sCurrentStatus = clsParamVar.GetValue(typConnection, "MANIFEST_STATUS", ReturnTypes.NumField1, e_ManifestStatus.ManifestInTransit, ReturnTypes.Description, False,
                                                                 False)
 
             ' Any setting other than No, including an empty value, requires a vehicle type.
@@ -490,7 +490,7 @@ Partial Public Class clsTMS_Manifest
             ' empty query result reads as available.
             If Not CheckFleetAvailability(typManifest, typConnection) Then
                 typConnection.chlHandler.MLMsg_Handler("frmTMS_Manifest_33", MsgBoxStyle.Exclamation, clsParamVar.GetValue(typConnection, "MANIFEST_STATUS",
-                                                                ReturnTypes.ID, e_ManifestStatus.ManifestInTransit, ReturnTypes.Description,
+                                                                ReturnTypes.NumField1, e_ManifestStatus.ManifestInTransit, ReturnTypes.Description,
                                                                 False,
                                                                 False))
                 Return False
@@ -553,7 +553,7 @@ Partial Public Class clsTMS_Manifest
             sSQL = "SELECT TOP 1 Fleet.FleetNo FROM TMS_ManifestFleet "
             sSQL &= " INNER JOIN Fleet ON Fleet.ID = TMS_ManifestFleet.FleetID "
             sSQL &= String.Format(" WHERE TMS_ManifestFleet.ManifestID = {0}", typManifest.ID)
-            sSQL &= String.Format(" AND FleetStatusID <> {0}", clsParamVar.GetID(typConnection, "VEHICLE_STATUS", eFleetStatus.Available, ReturnTypes.ID))
+            sSQL &= String.Format(" AND FleetStatusID <> {0}", clsParamVar.GetID(typConnection, "VEHICLE_STATUS", eFleetStatus.Available, ReturnTypes.NumField1))
 
             datRecords = typConnection.dbcConnector.GetDataSet(sSQL)
 
@@ -596,7 +596,7 @@ Partial Public Class clsTMS_Manifest
                 sSQL &= " INNER JOIN TMS_Consignment ON TMS_Consignment.ID = TMS_ManifestLine.ConsignmentID "
             End If
             sSQL &= String.Format(" WHERE ManifestID IN(SELECT ID FROM TMS_Manifest WHERE ID = {0} OR ParentID = {1})", lManifestID, lManifestID)
-            sSQL &= String.Format(" AND LineStatusID = {0}", clsParamVar.GetID(typConnection, "TRACKING_STATUS", CInt(e_TrackingStatus.Proposed), ReturnTypes.ID, False))
+            sSQL &= String.Format(" AND LineStatusID = {0}", clsParamVar.GetID(typConnection, "TRACKING_STATUS", CInt(e_TrackingStatus.Proposed), ReturnTypes.NumField1, False))
             If bShowDirectAsTwoRecords Then
                 ' With the preference on, direct delivery consignments' lines of ManifestType 3
                 ' are not counted as Proposed.

@@ -35,9 +35,9 @@ Partial Public Class clsTMS_Manifest
             ' Closed and cancelled orders are left out through this NOT IN list, so they never
             ' block. The list is closed at the next numbered line, and both IDs must stay inside
             ' it.
-            sSql &= " AND CustomerOrder.OperationalStatusID NOT IN( " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", 6, LANTAVIA.Enums.ReturnTypes.ID, False) 'does not block if "closed"
+            sSql &= " AND CustomerOrder.OperationalStatusID NOT IN( " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", 6, LANTAVIA.Enums.ReturnTypes.NumField1, False) 'does not block if "closed"
             'status 9 = cancel.
-            sSql &= ", " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", 9, LANTAVIA.Enums.ReturnTypes.ID, False) 'does not block if "Cancelled"
+            sSql &= ", " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", 9, LANTAVIA.Enums.ReturnTypes.NumField1, False) 'does not block if "Cancelled"
             sSql &= ")"
             ' Grouping gives each order and back order one entry even when several consignments on
             ' the manifest point to it. TOP 10 limits the message to ten orders.
@@ -100,8 +100,8 @@ Partial Public Class clsTMS_Manifest
             sSql &= " INNER JOIN TMS_Consignment ON TMS_Consignment.ID = TMS_ManifestLine.ConsignmentID " & ControlChars.NewLine
             sSql &= " INNER JOIN SalesOrder ON SalesOrder.ID = TMS_Consignment.CustomerOrderID " & ControlChars.NewLine
             sSql &= " WHERE TMS_ManifestLine.ManifestID = " & lManifestID & ControlChars.NewLine
-            sSql &= " AND SalesOrder.OperationalStatusID NOT IN( " & clsParamVar.GetID(typConnection, "SALES_ORDER_PHYSICAL_STATUS", 6, LANTAVIA.Enums.ReturnTypes.ID, False) & ControlChars.NewLine 'does not block if "closed"
-            sSql &= ", " & clsParamVar.GetID(typConnection, "SALES_ORDER_PHYSICAL_STATUS", 10, LANTAVIA.Enums.ReturnTypes.ID, False) & ControlChars.NewLine 'does not block if "Cancelled"
+            sSql &= " AND SalesOrder.OperationalStatusID NOT IN( " & clsParamVar.GetID(typConnection, "SALES_ORDER_PHYSICAL_STATUS", 6, LANTAVIA.Enums.ReturnTypes.NumField1, False) & ControlChars.NewLine 'does not block if "closed"
+            sSql &= ", " & clsParamVar.GetID(typConnection, "SALES_ORDER_PHYSICAL_STATUS", 10, LANTAVIA.Enums.ReturnTypes.NumField1, False) & ControlChars.NewLine 'does not block if "Cancelled"
             sSql &= ")" & ControlChars.NewLine
             sSql &= " GROUP BY SalesOrder.OrderNo, SalesOrder.BackOrderNo "
             dsData = typConnection.dbcConnector.GetDataSet(sSql)
@@ -155,7 +155,7 @@ Partial Public Class clsTMS_Manifest
             'Manipulate the 'eValidLineStatus' to get list of values 
             For Each eStatus As e_TrackingStatus In eValidLineStatus
                 If bAddComma Then sSql &= ", "
-                sSql &= clsParamVar.GetID(typConnection, "TRACKING_STATUS", eStatus, LANTAVIA.Enums.ReturnTypes.ID, False)
+                sSql &= clsParamVar.GetID(typConnection, "TRACKING_STATUS", eStatus, LANTAVIA.Enums.ReturnTypes.NumField1, False)
                 bAddComma = True
             Next
             sSql &= ")"
@@ -204,7 +204,7 @@ Partial Public Class clsTMS_Manifest
                 typManifest = GetTMS_Manifest(lManifestID, typConnection, True)
             End If
 
-            If typManifest.StatusID <> clsParamVar.GetID(typConnection, "MANIFEST_STATUS", 1, LANTAVIA.Enums.ReturnTypes.ID, False) Then
+            If typManifest.StatusID <> clsParamVar.GetID(typConnection, "MANIFEST_STATUS", 1, LANTAVIA.Enums.ReturnTypes.NumField1, False) Then
                 ' Cannot arrive a manifest that is not into transit
                 Return True
             End If
@@ -225,7 +225,7 @@ Partial Public Class clsTMS_Manifest
                 ' new.
                 lOldStatusID = typManifest.StatusID
                 typManifest.ActStartDateTime = Now
-                typManifest.StatusID = clsParamVar.GetID(typConnection, "MANIFEST_STATUS", 2, LANTAVIA.Enums.ReturnTypes.ID, False)
+                typManifest.StatusID = clsParamVar.GetID(typConnection, "MANIFEST_STATUS", 2, LANTAVIA.Enums.ReturnTypes.NumField1, False)
                 sSql = GetSQL_Update_TMS_Manifest(typManifest, typConnection, False)
                 bSuccess = typConnection.dbcConnector.ExecTransaction(sSql)
                 'Adds to the manifest status change in the audit log.
@@ -236,7 +236,7 @@ Partial Public Class clsTMS_Manifest
             If bSuccess AndAlso typManifest.IsParent = 1 Then
                 ' Child manifests get only their StatusID set, through ParentID. Their audit
                 ' entries and fleet rows are not touched here.
-                sSql = $"UPDATE TMS_Manifest SET StatusID = {clsParamVar.GetID(typConnection, "MANIFEST_STATUS", 2, LANTAVIA.Enums.ReturnTypes.ID, False)} WHERE ParentID = {lManifestID}"
+                sSql = $"UPDATE TMS_Manifest SET StatusID = {clsParamVar.GetID(typConnection, "MANIFEST_STATUS", 2, LANTAVIA.Enums.ReturnTypes.NumField1, False)} WHERE ParentID = {lManifestID}"
                 bSuccess = typConnection.dbcConnector.ExecTransaction(sSql)
             End If
 
@@ -244,7 +244,7 @@ Partial Public Class clsTMS_Manifest
             If bSuccess Then
                 ' Only vehicles linked to this manifest through TMS_ManifestFleet are reset to the
                 ' first VEHICLE_STATUS value.
-                sSql = $" UPDATE [Fleet] SET [FleetStatusID] = {clsParamVar.GetID(typConnection, "VEHICLE_STATUS", 1, LANTAVIA.Enums.ReturnTypes.ID, False)} "
+                sSql = $" UPDATE [Fleet] SET [FleetStatusID] = {clsParamVar.GetID(typConnection, "VEHICLE_STATUS", 1, LANTAVIA.Enums.ReturnTypes.NumField1, False)} "
                 sSql &= " FROM TMS_ManifestFleet "
                 sSql &= " INNER JOIN Fleet ON Fleet.ID = TMS_ManifestFleet.FleetID "
                 sSql &= $" WHERE TMS_ManifestFleet.ManifestID = {lManifestID}"
@@ -293,7 +293,7 @@ Partial Public Class clsTMS_Manifest
 
             ' Only Unclosed manifests go on to be loaded. Loaded counts as success with no
             ' changes, and every other status fails.
-            Select Case clsParamVar.GetEnum(typConnection, "MANIFEST_STATUS", typManifest.StatusID, LANTAVIA.Enums.ReturnTypes.ID, False)
+            Select Case clsParamVar.GetEnum(typConnection, "MANIFEST_STATUS", typManifest.StatusID, LANTAVIA.Enums.ReturnTypes.NumField1, False)
                 Case e_ManifestStatus.Loaded
                     ' Already loaded
                     Return True

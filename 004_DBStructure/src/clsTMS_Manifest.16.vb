@@ -78,7 +78,7 @@ Partial Public Class clsTMS_Manifest
 
                                 Case LANTAVIA.Enums.TrueFalseErrorType.False
 
-                                    Dim eCnStatus = GetEnum(typConnection, "CONSIGN_OPER_STATUS", datSet.Tables(0).Rows(0).Item("PhysicalStatusID"), ReturnTypes.ID, False)
+                                    Dim eCnStatus = GetEnum(typConnection, "CONSIGN_OPER_STATUS", datSet.Tables(0).Rows(0).Item("PhysicalStatusID"), ReturnTypes.NumField1, False)
 
                                     Select Case eCnStatus
                                         Case eConsignOperStatus.PickedUp
@@ -91,7 +91,7 @@ Partial Public Class clsTMS_Manifest
                             ' set, NONE overwrites Available.
                             If bCompletedPicked Then
                                 strSql = "UPDATE TMS_Consignment SET PhysicalStatusID = " & cCRLF
-                                strSql &= GetID(typConnection, "CONSIGN_OPER_STATUS", eConsignOperStatus.Available, ReturnTypes.ID, False) & cCRLF
+                                strSql &= GetID(typConnection, "CONSIGN_OPER_STATUS", eConsignOperStatus.Available, ReturnTypes.NumField1, False) & cCRLF
                                 strSql &= " FROM TMS_Consignment WHERE ID = " & typLine.ConsignmentID & cCRLF & vbCrLf
                                 If bHasWorked Then bHasWorked = typConnection.dbcConnector.ExecTransaction(strSql)
                             End If
@@ -100,7 +100,7 @@ Partial Public Class clsTMS_Manifest
                             ' consignment status goes back to NONE.
                             If bUndelivered Then
                                 strSql = "UPDATE TMS_Consignment SET PhysicalStatusID = " & cCRLF
-                                strSql &= GetID(typConnection, "CONSIGN_OPER_STATUS", eConsignOperStatus.Entered, ReturnTypes.ID, False) & cCRLF
+                                strSql &= GetID(typConnection, "CONSIGN_OPER_STATUS", eConsignOperStatus.Entered, ReturnTypes.NumField1, False) & cCRLF
                                 strSql &= " FROM TMS_Consignment WHERE ID = " & typLine.ConsignmentID & cCRLF & vbCrLf
                                 If bHasWorked Then bHasWorked = typConnection.dbcConnector.ExecTransaction(strSql)
 
@@ -117,7 +117,7 @@ Partial Public Class clsTMS_Manifest
                                 If typLine.CNItemLineID > 0 Then
                                     strSql &= " AND CNItemLineID IN(" & String.Join(",", lstCnItem) & ")"
                                 End If
-                                strSql &= " AND LocationReferenceTypeID = " & GetID(typConnection, "TRACKING_LOCATION", e_TrackingLocation.Depot, ReturnTypes.ID, False)
+                                strSql &= " AND LocationReferenceTypeID = " & GetID(typConnection, "TRACKING_LOCATION", e_TrackingLocation.Depot, ReturnTypes.NumField1, False)
                                 bHasWorked = typConnection.dbcConnector.ExecTransaction(strSql)
                             Else
                                 strSql = "SELECT TMS_Manifest.ToDepotID FROM TMS_Manifest INNER JOIN TMS_ManifestLine ON TMS_ManifestLine.ManifestID = TMS_Manifest.ID WHERE TMS_ManifestLine.ID = " & dicPackages(lPackage)
@@ -127,7 +127,7 @@ Partial Public Class clsTMS_Manifest
                                 If typLine.CNItemLineID > 0 Then
                                     strSql &= " AND CNItemLineID IN(" & String.Join(",", lstCnItem) & ")"
                                 End If
-                                strSql &= " AND LocationReferenceTypeID = " & GetID(typConnection, "TRACKING_LOCATION", e_TrackingLocation.Depot, ReturnTypes.ID, False)
+                                strSql &= " AND LocationReferenceTypeID = " & GetID(typConnection, "TRACKING_LOCATION", e_TrackingLocation.Depot, ReturnTypes.NumField1, False)
                                 strSql &= " AND LocationReferenceID = " & datSet.Tables(0).Rows(0).Item("ToDepotID")
                                 bHasWorked = typConnection.dbcConnector.ExecTransaction(strSql)
                             End If
@@ -340,7 +340,7 @@ Partial Public Class clsTMS_Manifest
                     End If
                 End If
 
-                Dim lAllocateAction As Long = GetID(typConnection, "BARCODE_SCAN_ACTION", eBarcodeScanAction.AllocateBarcodeFromToDepot, ReturnTypes.ID, False)
+                Dim lAllocateAction As Long = GetID(typConnection, "BARCODE_SCAN_ACTION", eBarcodeScanAction.AllocateBarcodeFromToDepot, ReturnTypes.NumField1, False)
                 Dim bAllocateSuccess As Boolean = typBSL.ScanActionID = lAllocateAction
 
                 ' ManifestID is -1 when no manifest line for the consignment sits on a
@@ -426,8 +426,8 @@ Partial Public Class clsTMS_Manifest
                 strSql &= $"    WHERE TMS_ManifestLine.ConsignmentID = {lConsignmentID}"
                 strSql &= $"    AND TMS_ManifestLine.CNItemLineID = {lCNItemLineID}"
                 strSql &= $"          AND TMS_Manifest.FromDepotID <> {typBSL.DepotID}"
-                strSql &= $"    AND TMS_Manifest.StatusID = {DBStructure.clsParamVar.GetID(typConnection, "MANIFEST_STATUS", e_ManifestStatus.Active, ReturnTypes.ID, False)}"
-                strSql &= $"    AND TMS_ManifestLine.LineStatusID <> {DBStructure.clsParamVar.GetID(typConnection, "MANIFEST_STATUS", e_ManifestStatus.Completed, ReturnTypes.ID, False)}"
+                strSql &= $"    AND TMS_Manifest.StatusID = {DBStructure.clsParamVar.GetID(typConnection, "MANIFEST_STATUS", e_ManifestStatus.Active, ReturnTypes.NumField1, False)}"
+                strSql &= $"    AND TMS_ManifestLine.LineStatusID <> {DBStructure.clsParamVar.GetID(typConnection, "MANIFEST_STATUS", e_ManifestStatus.Completed, ReturnTypes.NumField1, False)}"
 
                 typConnection.dbcConnector.ExecSQL(strSql)
             Next

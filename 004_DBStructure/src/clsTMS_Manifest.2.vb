@@ -82,10 +82,10 @@ Partial Public Class clsTMS_Manifest
             strSQL &= "   ,PRV.[LastMovementDate]   = getdate() " & vbCrLf
             ' clsParamVar looks up the status IDs while the string is built, so they go into the
             ' SQL as literal numbers.
-            strSQL &= "   ,PRV.[StatusID] = CASE WHEN PRV.LocationReferenceTypeID = " & clsParamVar.GetID(typConnection, "TRACKING_LOCATION", e_TrackingLocation.Manifest, ReturnTypes.ID, False) & " THEN " & vbCrLf
-            strSQL &= "           " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.FIRSTAVAIL, ReturnTypes.ID, False) & vbCrLf
+            strSQL &= "   ,PRV.[StatusID] = CASE WHEN PRV.LocationReferenceTypeID = " & clsParamVar.GetID(typConnection, "TRACKING_LOCATION", e_TrackingLocation.Manifest, ReturnTypes.NumField1, False) & " THEN " & vbCrLf
+            strSQL &= "           " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.FIRSTAVAIL, ReturnTypes.NumField1, False) & vbCrLf
             strSQL &= "   ELSE " & vbCrLf
-            strSQL &= "           " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.TASK_COMPLETED_AWAITING_LOADING, ReturnTypes.ID, False) & vbCrLf
+            strSQL &= "           " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.TASK_COMPLETED_AWAITING_LOADING, ReturnTypes.NumField1, False) & vbCrLf
             strSQL &= "   END" & vbCrLf
             strSQL &= " FROM [TMS_ConsignmentPlanning] AS [PRV] "
             strSQL &= " INNER JOIN [TMS_ManifestLine] AS [MTRK] ON PRV.ID = MTRK.PrevPlanningID "
@@ -144,7 +144,7 @@ Partial Public Class clsTMS_Manifest
             ' status.
             sb.AppendLine("  ,PRV.[StatusID] = CASE WHEN PRV.LocationReferenceTypeID = " & typTrackingParams.PickupLocationID & " THEN ")
             sb.AppendLine("       " & typTrackingParams.PickupStatusID)
-            sb.AppendLine(String.Format("    WHEN PRV.StatusID = {0} THEN ", clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.TASK_COMPLETED_AWAITING_RETURN, ReturnTypes.ID, False)))
+            sb.AppendLine(String.Format("    WHEN PRV.StatusID = {0} THEN ", clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.TASK_COMPLETED_AWAITING_RETURN, ReturnTypes.NumField1, False)))
             sb.AppendLine("        PRV.StatusID ")
             ' ManifestType is compared with the eTrackingLocationTypes values directly. VB's &
             ' turns an enum into its number, not its name, whereas status IDs go through
@@ -155,13 +155,13 @@ Partial Public Class clsTMS_Manifest
             ''' Start of DPDEV-775 ''''
 
             sb.AppendLine("    WHEN MTRK.ManifestType = " & e_TrackingLocation.Remove & " THEN ")
-            sb.AppendLine("       " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.DEPOT_RUN_COMPLETED, ReturnTypes.ID, False))
+            sb.AppendLine("       " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.DEPOT_RUN_COMPLETED, ReturnTypes.NumField1, False))
             sb.AppendLine("    WHEN MTRK.ManifestType = " & e_TrackingLocation.Load & " THEN ")
-            sb.AppendLine("       " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.SUB_MANIFEST_LOADED, ReturnTypes.ID, False))
+            sb.AppendLine("       " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.SUB_MANIFEST_LOADED, ReturnTypes.NumField1, False))
             sb.AppendLine("    WHEN MTRK.ManifestType = " & e_TrackingLocation.Unload & " THEN ")
-            sb.AppendLine("       " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.SUB_MANIFEST_UNLOADED, ReturnTypes.ID, False))
+            sb.AppendLine("       " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.SUB_MANIFEST_UNLOADED, ReturnTypes.NumField1, False))
             sb.AppendLine("    WHEN MTRK.ManifestType = " & e_TrackingLocation.Through & " THEN ")
-            sb.AppendLine("       " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.SUB_MANIFEST_THROUGH_COMPLETE, ReturnTypes.ID, False))
+            sb.AppendLine("       " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.SUB_MANIFEST_THROUGH_COMPLETE, ReturnTypes.NumField1, False))
 
             sb.AppendLine("    WHEN MTRK.LineStatusID = " & typTrackingParams.ActiveStatusID & " THEN ")
             sb.AppendLine("       " & typTrackingParams.ReadyStatusID)
@@ -352,7 +352,7 @@ Partial Public Class clsTMS_Manifest
     Public Shared Function GetSQL_SetParentConsignmentPhisicalState(ByVal lstManifestLineID As List(Of Long), ByVal typConnection As IConnectionVars) As String
         Dim strSQL As String
         Try
-            strSQL = " UPDATE TMS_Consignment SET PhysicalStatusID = " & clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", eConsignOperStatus.UNLOADED_ONPALLET, ReturnTypes.ID, False)
+            strSQL = " UPDATE TMS_Consignment SET PhysicalStatusID = " & clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", eConsignOperStatus.UNLOADED_ONPALLET, ReturnTypes.NumField1, False)
             strSQL = strSQL & " WHERE TMS_Consignment.ID IN ( " & vbCrLf
             strSQL = strSQL & " SELECT DISTINCT(ParentC.ID) FROM TMS_ManifestLine ML " & vbCrLf
             strSQL = strSQL & " INNER JOIN TMS_Consignment ChildC ON ChildC.ID = ML.ConsignmentID And ChildC.MultiLoadFlag <> 0 AND ML.ID IN (" & String.Join(",", lstManifestLineID) & ") " & vbCrLf

@@ -36,12 +36,12 @@ Partial Public Class clsTMS_Manifest
 
             End If
             ' Only lines in one of these six statuses are touched.
-            sWhere &= " AND MTRK.LineStatusID IN( " & clsParamVar.GetID(typConnection, clsParamVar.CAT_TRCK_STAT, e_TrackingStatus.AtDestination, ReturnTypes.ID) & _
-                                                ", " & clsParamVar.GetID(typConnection, clsParamVar.CAT_TRCK_STAT, e_TrackingStatus.OutForDelivery, ReturnTypes.ID) & _
-                                                ", " & clsParamVar.GetID(typConnection, clsParamVar.CAT_TRCK_STAT, e_TrackingStatus.WaitingForDispatch, ReturnTypes.ID) & _
-                                                ", " & clsParamVar.GetID(typConnection, clsParamVar.CAT_TRCK_STAT, e_TrackingStatus.WaitingForDeparture, ReturnTypes.ID) & _
-                                                ", " & clsParamVar.GetID(typConnection, clsParamVar.CAT_TRCK_STAT, e_TrackingStatus.ToBeProcessed, ReturnTypes.ID) & _
-                                                ", " & clsParamVar.GetID(typConnection, clsParamVar.CAT_TRCK_STAT, e_TrackingStatus.WaitingForLoading, ReturnTypes.ID) & ")" & vbCrLf
+            sWhere &= " AND MTRK.LineStatusID IN( " & clsParamVar.GetID(typConnection, clsParamVar.CAT_TRCK_STAT, e_TrackingStatus.AtDestination, ReturnTypes.NumField1) & _
+                                                ", " & clsParamVar.GetID(typConnection, clsParamVar.CAT_TRCK_STAT, e_TrackingStatus.OutForDelivery, ReturnTypes.NumField1) & _
+                                                ", " & clsParamVar.GetID(typConnection, clsParamVar.CAT_TRCK_STAT, e_TrackingStatus.WaitingForDispatch, ReturnTypes.NumField1) & _
+                                                ", " & clsParamVar.GetID(typConnection, clsParamVar.CAT_TRCK_STAT, e_TrackingStatus.WaitingForDeparture, ReturnTypes.NumField1) & _
+                                                ", " & clsParamVar.GetID(typConnection, clsParamVar.CAT_TRCK_STAT, e_TrackingStatus.ToBeProcessed, ReturnTypes.NumField1) & _
+                                                ", " & clsParamVar.GetID(typConnection, clsParamVar.CAT_TRCK_STAT, e_TrackingStatus.WaitingForLoading, ReturnTypes.NumField1) & ")" & vbCrLf
             sSQL = GetSQL_MainManifestContainerLinesToActive(sWhere, typConnection)
 
         Catch ex As Exception
@@ -73,7 +73,7 @@ Partial Public Class clsTMS_Manifest
             typSB.AppendLine("    PRV.[OutActualFlag]   = " & 1)
             typSB.AppendLine("   ,PRV.[OutProposedFlag]   = " & 0)
             typSB.AppendLine("   ,PRV.[LastMovementDate]   = getdate() ")
-            typSB.AppendLine("   ,PRV.[StatusID] = " & clsParamVar.GetID(typConnection, clsParamVar.CAT_TRCK_STAT, e_TrackingStatus.GOB, ReturnTypes.ID))
+            typSB.AppendLine("   ,PRV.[StatusID] = " & clsParamVar.GetID(typConnection, clsParamVar.CAT_TRCK_STAT, e_TrackingStatus.GOB, ReturnTypes.NumField1))
             typSB.AppendLine(" FROM [TMS_ConsignmentPlanning] AS [PRV] ")
             typSB.AppendLine(" INNER JOIN [TMS_ManifestLine] AS [MTRK] ON PRV.ID = MTRK.PrevPlanningID ")
             typSB.AppendLine(sWhere)
@@ -283,7 +283,7 @@ Partial Public Class clsTMS_Manifest
             sNewStatusID = clsParamVar.GetID(typConnection, clsParamVar.CAT_TRCK_STAT, eStatusType)
             sNewPlanningStatusID = clsParamVar.GetID(typConnection, clsParamVar.CAT_TRCK_STAT, e_TrackingStatus.WaitingForDeparture)
             '**Note: All Status vars are by definition set via a cross dock- This should not be allowed if HasFinalMile = False
-            sPreviousPlanningStatusID = clsParamVar.GetID(typConnection, clsParamVar.CAT_TRCK_STAT, e_TrackingStatus.OutForDelivery, ReturnTypes.ID)
+            sPreviousPlanningStatusID = clsParamVar.GetID(typConnection, clsParamVar.CAT_TRCK_STAT, e_TrackingStatus.OutForDelivery, ReturnTypes.NumField1)
 
             ' An empty line or status list gives "IN ()", which SQL Server rejects.
             sManifestLineWhere = " WHERE ManifestLine.ID IN(" & String.Join(",", lstManifestLineID) & ") " & vbCrLf

@@ -149,7 +149,7 @@ Partial Public Class clsTMS_Manifest
             End If
             Dim lstManifests As New List(Of cls_TMS_Manifest)
             Dim strSQL As String = ""
-            strSQL = GetSQL_TMS_Manifest(" WHERE ParentID = " & lParentManifestID & " AND StatusID <> " & clsParamVar.GetID(typConnection, "MANIFEST_STATUS", -1, e_ManifestStatus.Cancelled, False), typConnection)
+            strSQL = GetSQL_TMS_Manifest(" WHERE ParentID = " & lParentManifestID & " AND StatusID <> " & clsParamVar.GetID(typConnection, "MANIFEST_STATUS", -1, ReturnTypes.NumField1, False), typConnection)
 
             Dim typCurrentManifest As cls_TMS_Manifest
             Dim dstSet As DataSet = typConnection.dbcConnector.GetDataSet(strSQL)
@@ -185,7 +185,7 @@ Partial Public Class clsTMS_Manifest
             strSQL = "SELECT ID FROM TMS_Manifest "
             strSQL += " WHERE  "
             strSQL += " ParentID = " & lParentManifestID
-            strSQL += " AND StatusID <> " & clsParamVar.GetID(typConnection, "MANIFEST_STATUS", -1, e_ManifestStatus.Cancelled, False)
+            strSQL += " AND StatusID <> " & clsParamVar.GetID(typConnection, "MANIFEST_STATUS", -1, ReturnTypes.NumField1, False)
             strSQL += " ORDER BY ID "
 
             Dim dstSet As DataSet = typConnection.dbcConnector.GetDataSet(strSQL)
@@ -310,7 +310,7 @@ Partial Public Class clsTMS_Manifest
         CancelManifest = False
         Try
             Dim strSQL As String = ""
-            Dim lManifestStatusID As Long = clsParamVar.GetID(typConnection, "MANIFEST_STATUS", -1, e_ManifestStatus.Cancelled, False)
+            Dim lManifestStatusID As Long = clsParamVar.GetID(typConnection, "MANIFEST_STATUS", -1, ReturnTypes.NumField1, False)
 
             Dim lstManifestFleets As List(Of cls_TMS_ManifestFleet) = clsTMS_ManifestFleet.GetManifestFleets(lManifestID, typConnection)
             strSQL = GetSQL_SetTMS_ManifestStatus(lManifestID, lManifestStatusID, typConnection)
@@ -332,7 +332,7 @@ Partial Public Class clsTMS_Manifest
                 If typManifest Is Nothing Then
                     typManifest = clsTMS_Manifest.GetTMS_Manifest(lManifestID, typConnection, True)
                 End If
-                AdManifestStatusChangeToAuditLog(lManifestID, typManifest.ManifestNumber, clsParamVar.GetID(typConnection, "MANIFEST_STATUS", -1, e_ManifestStatus.Cancelled, False), typManifest.StatusID, typConnection, bWithinTxn)
+                AdManifestStatusChangeToAuditLog(lManifestID, typManifest.ManifestNumber, clsParamVar.GetID(typConnection, "MANIFEST_STATUS", -1, ReturnTypes.NumField1, False), typManifest.StatusID, typConnection, bWithinTxn)
             End If
 
         Catch exError As Exception

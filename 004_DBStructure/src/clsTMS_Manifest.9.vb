@@ -339,7 +339,7 @@ Partial Public Class clsTMS_Manifest
             ' slip at all.
             sSql &= " LEFT JOIN (SELECT TOP 1 ID FROM SalesOrderBulkSlip WHERE ManifestID = " & lManifestID & " ORDER BY ID DESC) AS PickSlip ON 1 = 1 "
             sSql &= " WHERE TMS_Consignment.ID = " & lConsignmentID
-            sSql &= " AND SalesOrder.OperationalStatusID = " & clsParamVar.GetID(typConnection, "SALES_ORDER_PHYSICAL_STATUS", 3, ReturnTypes.ID, False)
+            sSql &= " AND SalesOrder.OperationalStatusID = " & clsParamVar.GetID(typConnection, "SALES_ORDER_PHYSICAL_STATUS", 3, ReturnTypes.NumField1, False)
             sSql &= " AND PickSlip.ID IS NOT NULL "
 
             Return typConnection.dbcConnector.ExecTransaction(sSql)

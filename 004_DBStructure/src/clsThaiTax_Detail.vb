@@ -956,7 +956,7 @@ Public Class clsThaiTax_Detail
                     .Individual = typCreditorType.FlagField1 ' 20240827 Cleaned up business in placed in config instead of the flag. [paramID={2,19}]
                     ' PNDType is taken from the withholding form's PNDTypeID, mapped through the
                     ' WTAX_PNDTYPE parameters.
-                    .PNDType = clsParamVar.GetEnum(typConnection, "WTAX_PNDTYPE", typCreditorPayment.WithholdingTaxForm.PNDTypeID, ReturnTypes.ID, False) ' 20240827 Cleaned up business in placed in config instead of the flag. [paramID={2,19}]
+                    .PNDType = clsParamVar.GetEnum(typConnection, "WTAX_PNDTYPE", typCreditorPayment.WithholdingTaxForm.PNDTypeID, ReturnTypes.NumField1, False) ' 20240827 Cleaned up business in placed in config instead of the flag. [paramID={2,19}]
                 End With
             Next
         Catch ex As Exception
@@ -1135,7 +1135,7 @@ Public Class clsThaiTax_Detail
                     .Overseas = YesNoType.No
                     ' D16224 Thai Tax Report: records without a company branch are individuals.
                     .Individual = clsCommonFunctions.BooleanToYesNo(typPromptPayment.WithholdingTaxForm.CompBranch = "", typConnection)
-                    .PNDType = clsParamVar.GetEnum(typConnection, "WTAX_PNDTYPE", typPromptPayment.WithholdingTaxForm.PNDTypeID, ReturnTypes.ID, False) ' 20240827 Cleaned up business in placed in config instead of the flag. [paramID={2,19}]
+                    .PNDType = clsParamVar.GetEnum(typConnection, "WTAX_PNDTYPE", typPromptPayment.WithholdingTaxForm.PNDTypeID, ReturnTypes.NumField1, False) ' 20240827 Cleaned up business in placed in config instead of the flag. [paramID={2,19}]
                 End With
 
             Next

@@ -111,8 +111,8 @@ Public Class clsTransportPackageAudit
             ' Build to three.
             Dim sVersion As String = $"{assemblyVersion.Major}.{assemblyVersion.Minor.ToString("00")}.{assemblyVersion.Build.ToString("000")}"
             typTMS_TransportPackageAudit.TransportPackageID = lPackageID
-            typTMS_TransportPackageAudit.ActionID = clsParamVar.GetID(typConnection, "PACKAGE_AUDIT_ACTION", CInt(eAction), ReturnTypes.ID, False)
-            typTMS_TransportPackageAudit.SourceID = clsParamVar.GetID(typConnection, "PACKAGE_AUDIT_SOURCE", CInt(eSource), ReturnTypes.ID, False)
+            typTMS_TransportPackageAudit.ActionID = clsParamVar.GetID(typConnection, "PACKAGE_AUDIT_ACTION", CInt(eAction), ReturnTypes.NumField1, False)
+            typTMS_TransportPackageAudit.SourceID = clsParamVar.GetID(typConnection, "PACKAGE_AUDIT_SOURCE", CInt(eSource), ReturnTypes.NumField1, False)
             typTMS_TransportPackageAudit.ConsignmentID = lConsignmentID
             typTMS_TransportPackageAudit.CNItemLineID = lCNItemLineID
             typTMS_TransportPackageAudit.DateChanged = Now()
@@ -138,8 +138,8 @@ Public Class clsTransportPackageAudit
             Dim sbSQL As New StringBuilder
             Dim assemblyVersion As Version = Assembly.GetExecutingAssembly().GetName().Version
             Dim sVersion As String = $"{assemblyVersion.Major}.{assemblyVersion.Minor.ToString("00")}.{assemblyVersion.Build.ToString("000")}"
-            Dim lActionID As Long = clsParamVar.GetID(typConnection, "PACKAGE_AUDIT_ACTION", 2, ReturnTypes.ID, False)
-            Dim lSourceID As Long = clsParamVar.GetID(typConnection, "PACKAGE_AUDIT_SOURCE", CInt(eSource), ReturnTypes.ID, False)
+            Dim lActionID As Long = clsParamVar.GetID(typConnection, "PACKAGE_AUDIT_ACTION", 2, ReturnTypes.NumField1, False)
+            Dim lSourceID As Long = clsParamVar.GetID(typConnection, "PACKAGE_AUDIT_SOURCE", CInt(eSource), ReturnTypes.NumField1, False)
 
             sbSQL.AppendLine("INSERT INTO TMS_TransportPackageAudit")
             sbSQL.AppendLine(" ( ")
@@ -183,8 +183,8 @@ Public Class clsTransportPackageAudit
             Dim sbSQL As New StringBuilder
             Dim assemblyVersion As Version = Assembly.GetExecutingAssembly().GetName().Version
             Dim sVersion As String = $"{assemblyVersion.Major}.{assemblyVersion.Minor.ToString("00")}.{assemblyVersion.Build.ToString("000")}"
-            Dim lActionID As Long = clsParamVar.GetID(typConnection, "PACKAGE_AUDIT_ACTION", 3, ReturnTypes.ID, False)
-            Dim lSourceID As Long = clsParamVar.GetID(typConnection, "PACKAGE_AUDIT_SOURCE", CInt(eSource), ReturnTypes.ID, False)
+            Dim lActionID As Long = clsParamVar.GetID(typConnection, "PACKAGE_AUDIT_ACTION", 3, ReturnTypes.NumField1, False)
+            Dim lSourceID As Long = clsParamVar.GetID(typConnection, "PACKAGE_AUDIT_SOURCE", CInt(eSource), ReturnTypes.NumField1, False)
 
             sbSQL.AppendLine("INSERT INTO TMS_TransportPackageAudit")
             sbSQL.AppendLine(" ( ")
@@ -228,8 +228,8 @@ Public Class clsTransportPackageAudit
             Dim sbSQL As New StringBuilder
             Dim assemblyVersion As Version = Assembly.GetExecutingAssembly().GetName().Version
             Dim sVersion As String = $"{assemblyVersion.Major}.{assemblyVersion.Minor.ToString("00")}.{assemblyVersion.Build.ToString("000")}"
-            Dim lActionID As Long = clsParamVar.GetID(typConnection, "PACKAGE_AUDIT_ACTION", 3, ReturnTypes.ID, False)
-            Dim lSourceID As Long = clsParamVar.GetID(typConnection, "PACKAGE_AUDIT_SOURCE", CInt(eSource), ReturnTypes.ID, False)
+            Dim lActionID As Long = clsParamVar.GetID(typConnection, "PACKAGE_AUDIT_ACTION", 3, ReturnTypes.NumField1, False)
+            Dim lSourceID As Long = clsParamVar.GetID(typConnection, "PACKAGE_AUDIT_SOURCE", CInt(eSource), ReturnTypes.NumField1, False)
 
             sbSQL.AppendLine("INSERT INTO TMS_TransportPackageAudit")
             sbSQL.AppendLine(" ( ")

@@ -145,9 +145,9 @@ Public Class clsTransportPackageLine
                 ' The status set here depends on the row's location type. A match with
                 ' TRACKING_LOCATION 1 gets TRACKING_STATUS 1, and any other type gets
                 ' TRACKING_STATUS 3.
-                sbSQL.Append("UPDATE TMS_ConsignmentPlanning SET OutActualFlag = 0, StatusID = CASE WHEN LocationReferenceTypeID = " & clsParamVar.GetID(typConnection, "TRACKING_LOCATION", 1, ReturnTypes.ID, False))
-                sbSQL.AppendLine(" THEN " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", 1, ReturnTypes.ID, False))
-                sbSQL.AppendLine(" ELSE " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", 3, ReturnTypes.ID, False))
+                sbSQL.Append("UPDATE TMS_ConsignmentPlanning SET OutActualFlag = 0, StatusID = CASE WHEN LocationReferenceTypeID = " & clsParamVar.GetID(typConnection, "TRACKING_LOCATION", 1, ReturnTypes.NumField1, False))
+                sbSQL.AppendLine(" THEN " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", 1, ReturnTypes.NumField1, False))
+                sbSQL.AppendLine(" ELSE " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", 3, ReturnTypes.NumField1, False))
                 sbSQL.AppendLine(" END")
                 sbSQL.AppendLine(" FROM TMS_ConsignmentPlanning")
                 sbSQL.AppendLine(" INNER JOIN TMS_TransportPackageLine ON TMS_TransportPackageLine.PrevPlanningID = TMS_ConsignmentPlanning.ID")
@@ -187,9 +187,9 @@ Public Class clsTransportPackageLine
                 ' The new planning row is not given a TransportPackageID, so it is not tied to any
                 ' package. It is marked InActualFlag 1 at the current depot.
                 sbSQL.AppendLine("INSERT INTO TMS_ConsignmentPlanning(ConsignmentID, CNItemLineID, LocationReferenceTypeID, LocationReferenceID, InActualFlag, StatusID, LastMovementDate)")
-                sbSQL.AppendLine($"SELECT TMS_TransportPackageLine.ConsignmentID, TMS_TransportPackageLine.CNItemLineID, {clsParamVar.GetID(typConnection, "TRACKING_LOCATION", 3, ReturnTypes.ID, False)}")
+                sbSQL.AppendLine($"SELECT TMS_TransportPackageLine.ConsignmentID, TMS_TransportPackageLine.CNItemLineID, {clsParamVar.GetID(typConnection, "TRACKING_LOCATION", 3, ReturnTypes.NumField1, False)}")
                 sbSQL.AppendLine($", {typTransportPackage._CurrentDepotID}, 1 AS InActualFlag")
-                sbSQL.AppendLine($", {clsParamVar.GetID(typConnection, "TRACKING_STATUS", 3, ReturnTypes.ID, False)}, GetDate() AS LastMovementDate")
+                sbSQL.AppendLine($", {clsParamVar.GetID(typConnection, "TRACKING_STATUS", 3, ReturnTypes.NumField1, False)}, GetDate() AS LastMovementDate")
                 sbSQL.AppendLine(  "FROM TMS_TransportPackageLine ")
                 sbSQL.AppendLine($" WHERE TMS_TransportPackageLine.ID IN({String.Join(", ", lstPackageLineIDs)})")
 
@@ -198,12 +198,12 @@ Public Class clsTransportPackageLine
                 sbSQL.AppendLine(" AND TMS_TransportPackageLine.CNItemLineID = TMS_TransportPackageManifestLine.CNItemLineID ")
                 sbSQL.AppendLine(" INNER JOIN TMS_ManifestLine ON TMS_ManifestLine.ID = TMS_TransportPackageManifestLine.ManifestLineID ")
                 sbSQL.AppendLine(" WHERE TMS_TransportPackageLine.ID IN(" & String.Join(",", lstPackageLineIDs) & ")")
-                sbSQL.AppendLine($" AND TMS_ManifestLine.LineStatusID IN({clsParamVar.GetID(typConnection, "TRACKING_STATUS", 2, ReturnTypes.ID, False)}")
-                sbSQL.Append(", " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", 3, ReturnTypes.ID, False))
-                sbSQL.Append(", " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", 5, ReturnTypes.ID, False))
-                sbSQL.Append(", " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", 11, ReturnTypes.ID, False))
-                sbSQL.Append(", " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", 15, ReturnTypes.ID, False))
-                sbSQL.Append(", " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", 1, ReturnTypes.ID, False))
+                sbSQL.AppendLine($" AND TMS_ManifestLine.LineStatusID IN({clsParamVar.GetID(typConnection, "TRACKING_STATUS", 2, ReturnTypes.NumField1, False)}")
+                sbSQL.Append(", " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", 3, ReturnTypes.NumField1, False))
+                sbSQL.Append(", " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", 5, ReturnTypes.NumField1, False))
+                sbSQL.Append(", " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", 11, ReturnTypes.NumField1, False))
+                sbSQL.Append(", " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", 15, ReturnTypes.NumField1, False))
+                sbSQL.Append(", " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", 1, ReturnTypes.NumField1, False))
                 sbSQL.AppendLine(")")
 
                 ' This comes last because the INSERT and the manifest line DELETE above both join
@@ -305,7 +305,7 @@ Public Class clsTransportPackageLine
             sbSQL.AppendLine(") ")
             sbSQL.AppendLine("SELECT")
             sbSQL.AppendLine("	  TMS_ConsignmentPlanning.ConsignmentID")
-            sbSQL.AppendLine("	, " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", 7, ReturnTypes.ID, False))
+            sbSQL.AppendLine("	, " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", 7, ReturnTypes.NumField1, False))
             sbSQL.AppendLine("	, TMS_ConsignmentPlanning.LocationReferenceTypeID")
             ' The package planning row keeps the source row's location, is marked both in and out,
             ' and is tied to the package through TransportPackageID.
@@ -324,7 +324,7 @@ Public Class clsTransportPackageLine
             ' This UPDATE must stay after both INSERTs. All three select rows with InActualFlag =
             ' 1 and OutActualFlag = 0, and this one sets OutActualFlag to 1. Placed earlier, it
             ' would leave the INSERTs nothing to copy.
-            sbSQL.AppendLine($" UPDATE TMS_ConsignmentPlanning SET OutActualFlag = 1, StatusID = {clsParamVar.GetID(typConnection, "TRACKING_STATUS", 7, ReturnTypes.ID, False)}")
+            sbSQL.AppendLine($" UPDATE TMS_ConsignmentPlanning SET OutActualFlag = 1, StatusID = {clsParamVar.GetID(typConnection, "TRACKING_STATUS", 7, ReturnTypes.NumField1, False)}")
             sbSQL.AppendLine("WHERE ID IN (" & String.Join(",", lstPlanningIDs) & ")")
             sbSQL.AppendLine(" AND TMS_ConsignmentPlanning.InActualFlag = 1 AND OutActualFlag = 0 ")
             ' The manifest and audit steps below are separate calls, so a failure there leaves
@@ -361,12 +361,12 @@ Public Class clsTransportPackageLine
             sbSQL.AppendLine("INSERT INTO @ManifestLines")
             sbSQL.AppendLine("SELECT TMS_ManifestLine.ID")
             sbSQL.AppendLine("FROM TMS_ManifestLine")
-            sbSQL.Append($"WHERE TransportPackageID = {typPackage.ID} AND LineStatusID IN({clsParamVar.GetID(typConnection, "TRACKING_STATUS", 2, ReturnTypes.ID, False)}")
-            sbSQL.Append(", " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", 3, ReturnTypes.ID, False))
-            sbSQL.Append(", " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", 5, ReturnTypes.ID, False))
-            sbSQL.Append(", " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", 11, ReturnTypes.ID, False))
-            sbSQL.Append(", " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", 15, ReturnTypes.ID, False))
-            sbSQL.Append(", " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", 1, ReturnTypes.ID, False))
+            sbSQL.Append($"WHERE TransportPackageID = {typPackage.ID} AND LineStatusID IN({clsParamVar.GetID(typConnection, "TRACKING_STATUS", 2, ReturnTypes.NumField1, False)}")
+            sbSQL.Append(", " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", 3, ReturnTypes.NumField1, False))
+            sbSQL.Append(", " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", 5, ReturnTypes.NumField1, False))
+            sbSQL.Append(", " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", 11, ReturnTypes.NumField1, False))
+            sbSQL.Append(", " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", 15, ReturnTypes.NumField1, False))
+            sbSQL.Append(", " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", 1, ReturnTypes.NumField1, False))
             sbSQL.AppendLine(")")
             sbSQL.AppendLine(clsTransportPackageManifestLine.GetSQL_Insert_TMS_TransportPackageManifestLineFromManifest("@ManifestLines", typConnection, lstPlanningIDs))
 
@@ -437,7 +437,7 @@ Public Class clsTransportPackageLine
             sbSQL.AppendLine(") ")
             sbSQL.AppendLine("SELECT")
             sbSQL.AppendLine("	  TMS_ConsignmentPlanning.ConsignmentID")
-            sbSQL.AppendLine("	, " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", 7, ReturnTypes.ID, False))
+            sbSQL.AppendLine("	, " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", 7, ReturnTypes.NumField1, False))
             sbSQL.AppendLine("	, TMS_ConsignmentPlanning.LocationReferenceTypeID")
             sbSQL.AppendLine("	, TMS_ConsignmentPlanning.LocationReferenceID")
             sbSQL.AppendLine("	, 0 AS InProposedFlag")
@@ -453,7 +453,7 @@ Public Class clsTransportPackageLine
             ' This must stay after both INSERTs. It sets OutActualFlag to 1, and the INSERTs only
             ' pick the row while OutActualFlag is still 0.
             sbSQL.Append(" UPDATE TMS_ConsignmentPlanning SET OutActualFlag = 1, StatusID = ")
-            sbSQL.Append(clsParamVar.GetID(typConnection, "TRACKING_STATUS", 7, ReturnTypes.ID, False) & $" WHERE ID = {typTMS_TransportPackageLine.PrevPlanningID}")
+            sbSQL.Append(clsParamVar.GetID(typConnection, "TRACKING_STATUS", 7, ReturnTypes.NumField1, False) & $" WHERE ID = {typTMS_TransportPackageLine.PrevPlanningID}")
             sbSQL.AppendLine(" AND OutActualFlag = 0")
 
         Catch ex As Exception

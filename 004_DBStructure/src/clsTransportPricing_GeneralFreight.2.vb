@@ -38,9 +38,9 @@ Partial Public Class clsTransportPricing_GeneralFreight
             End If
 
             'Set up a comma separated list string of the financial statuses of consignments that have already been priced
-            strFinStatus = clsParamVar.GetID(_typConnection, "CONSIGN_FIN_STATUS", eConsignFinStatus.InProgress, ReturnTypes.ID, False)
-            strFinStatus = strFinStatus & ", " & clsParamVar.GetID(_typConnection, "CONSIGN_FIN_STATUS", eConsignFinStatus.Edited, ReturnTypes.ID, False)
-            strFinStatus = strFinStatus & ", " & clsParamVar.GetID(_typConnection, "CONSIGN_FIN_STATUS", eConsignFinStatus.Priced, ReturnTypes.ID, False)
+            strFinStatus = clsParamVar.GetID(_typConnection, "CONSIGN_FIN_STATUS", eConsignFinStatus.InProgress, ReturnTypes.NumField1, False)
+            strFinStatus = strFinStatus & ", " & clsParamVar.GetID(_typConnection, "CONSIGN_FIN_STATUS", eConsignFinStatus.Edited, ReturnTypes.NumField1, False)
+            strFinStatus = strFinStatus & ", " & clsParamVar.GetID(_typConnection, "CONSIGN_FIN_STATUS", eConsignFinStatus.Priced, ReturnTypes.NumField1, False)
             'Check for any otherconsignments that can be consolidated with this one
             'Consignment relationship OR Manifest line relationship
             strSQLQuery = "SELECT DISTINCT TMS_Consignment.ID, TMS_Consignment.PickupDepotID FROM TMS_Consignment "
@@ -51,7 +51,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
             strSQLQuery &= " AND ReceiverAddressID = " & typConsignment.ReceiverAddressID
             'Check for both manifest as well as auto delivery, if this consignment is autodelivery
             strSQLQuery &= String.Format(" AND ((TMS_Consignment.AutoDelivery = 1 AND TMS_ManifestLine.ManifestType = {0}) OR (TMS_ManifestLine.ManifestType = {1} ", CInt(e_ManifestType.AutoDelivery), CInt(e_ManifestType.Delivery))
-            strSQLQuery &= " AND TMS_ManifestLine.LineStatusID <> " & clsParamVar.GetID(_typConnection, "MANIFEST_STATUS", e_ManifestStatus.Removed, ReturnTypes.ID, False) & "))"
+            strSQLQuery &= " AND TMS_ManifestLine.LineStatusID <> " & clsParamVar.GetID(_typConnection, "MANIFEST_STATUS", e_ManifestStatus.Removed, ReturnTypes.NumField1, False) & "))"
             ' The subquery bracket opened here is closed in both the auto delivery branch and the
             ' delivery branch.
             strSQLQuery &= " AND TMS_ManifestLine.ManifestID IN (SELECT ManifestID FROM TMS_ManifestLine WHERE ConsignmentID = " & typConsignment.ID
@@ -59,7 +59,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                 strSQLQuery &= " AND TMS_ManifestLine.ManifestType = " & e_ManifestType.AutoDelivery & ")"
             Else
                 strSQLQuery &= " AND TMS_ManifestLine.ManifestType = " & e_ManifestType.Delivery
-                strSQLQuery &= " AND TMS_ManifestLine.LineStatusID <> " & clsParamVar.GetID(_typConnection, "TRACKING_STATUS", e_ManifestStatus.Removed, ReturnTypes.ID, False) & ")"
+                strSQLQuery &= " AND TMS_ManifestLine.LineStatusID <> " & clsParamVar.GetID(_typConnection, "TRACKING_STATUS", e_ManifestStatus.Removed, ReturnTypes.NumField1, False) & ")"
             End If
             strSQLQuery &= " AND TMS_Consignment.ID <> " & typConsignment.ID
             strSQLQuery &= " AND TMS_Consignment.OverrideSubTotal = 0 "
@@ -297,7 +297,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                 ' above the allowed variance for the dimension type. The difference is absolute,
                 ' so actuals below the declared value count the same way.
                 decTolerance = (decDifference / decDeclared) * 100
-                If decTolerance > clsParamVar.GetNumericValue(_typConnection, "FREIGHT_DIMENSION_ALLOWED_VARIANCE", ReturnTypes.ID, clsParamVar.GetID(_typConnection, "FREIGHT_DIMENSION_TYPE", eFieldType, ReturnTypes.ID, False), ReturnTypes.NumField1, False, False) Then
+                If decTolerance > clsParamVar.GetNumericValue(_typConnection, "FREIGHT_DIMENSION_ALLOWED_VARIANCE", ReturnTypes.ID, clsParamVar.GetID(_typConnection, "FREIGHT_DIMENSION_TYPE", eFieldType, ReturnTypes.NumField1, False), ReturnTypes.NumField1, False, False) Then
                     typLine._CalculateUsingDeclared = False
                 End If
             End If

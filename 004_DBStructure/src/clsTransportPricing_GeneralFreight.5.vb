@@ -277,7 +277,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                         decTotalCubic += typLine.Metrics.Cubic
                         _bAnyWeightBasedItems = True
                         typMainPricingCode.AssignValuesToPricingCode(typConsignment, CLng(iLine))                     'assign values to the pricing code object per line
-                        typMainPricingCode.SetPricingTableID(enumPricingTableType.CalculationMethod, clsParamVar.GetID(_typConnection, "PRICING_CALC_METHOD", 1, ReturnTypes.ID, False))
+                        typMainPricingCode.SetPricingTableID(enumPricingTableType.CalculationMethod, clsParamVar.GetID(_typConnection, "PRICING_CALC_METHOD", 1, ReturnTypes.NumField1, False))
                         bLineContainsCube = True
 
                     Next
@@ -311,7 +311,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
 
                     If typPricingCode IsNot typMainPricingCode Then
                         typPricingCode.AssignValuesToPricingCode(typConsignment, 0)
-                        typPricingCode.SetPricingTableID(enumPricingTableType.CalculationMethod, clsParamVar.GetID(_typConnection, "PRICING_CALC_METHOD", 1, ReturnTypes.ID, False))
+                        typPricingCode.SetPricingTableID(enumPricingTableType.CalculationMethod, clsParamVar.GetID(_typConnection, "PRICING_CALC_METHOD", 1, ReturnTypes.NumField1, False))
                         loadChargeLines = New Dictionary(Of Integer, cls_TMS_ConsignmentLine)
                         For iLine As Integer = 0 To typConsignment.ConsignmentLines.Length - 1
                             result = typConsignment.ConsignmentLines(iLine).CalcDescription

@@ -57,11 +57,11 @@ Public Class clsWarehousePricing_StockOrder
 
             Dim lTest As New List(Of Long)
 
-            lTest.Add(clsParamVar.GetID(_typConnection, "STOCK_ORDER_FIN_STATUS", 6, ReturnTypes.ID, False))
-            lTest.Add(clsParamVar.GetID(_typConnection, "STOCK_ORDER_FIN_STATUS", 5, ReturnTypes.ID, False))
-            lTest.Add(clsParamVar.GetID(_typConnection, "STOCK_ORDER_FIN_STATUS", 3, ReturnTypes.ID, False))
-            lTest.Add(clsParamVar.GetID(_typConnection, "STOCK_ORDER_FIN_STATUS", 4, ReturnTypes.ID, False))
-            lTest.Add(clsParamVar.GetID(_typConnection, "STOCK_ORDER_FIN_STATUS", 7, ReturnTypes.ID, False))
+            lTest.Add(clsParamVar.GetID(_typConnection, "STOCK_ORDER_FIN_STATUS", 6, ReturnTypes.NumField1, False))
+            lTest.Add(clsParamVar.GetID(_typConnection, "STOCK_ORDER_FIN_STATUS", 5, ReturnTypes.NumField1, False))
+            lTest.Add(clsParamVar.GetID(_typConnection, "STOCK_ORDER_FIN_STATUS", 3, ReturnTypes.NumField1, False))
+            lTest.Add(clsParamVar.GetID(_typConnection, "STOCK_ORDER_FIN_STATUS", 4, ReturnTypes.NumField1, False))
+            lTest.Add(clsParamVar.GetID(_typConnection, "STOCK_ORDER_FIN_STATUS", 7, ReturnTypes.NumField1, False))
 
             ' Orders in any of these financial statuses are logged and returned unchanged.
             If lTest.Contains(typStockOrder.FinancialStatusID) Then

@@ -888,6 +888,8 @@ namespace LANTAVIA.Enums
         NumField13 = 42,
         NumField14 = 43,
         NumField15 = 44,
+        // Columns of [Param] the callers read that the list above did not hold.
+        TextField15 = 48, TextField21 = 49, NumField16 = 50, NumField36 = 51, NumField37 = 52,
         // Results clsPickFaceReplenishment reports (not column names).
         Error = 45, Partial = 46, Complete = 47
     }
