@@ -901,6 +901,7 @@ CREATE TABLE [MFG_WorkCentre] (
     [OverheadPerc] decimal(18,6) NOT NULL DEFAULT 0,
     [Offsite] int NOT NULL DEFAULT 0,
     [ReportSequence] int NOT NULL DEFAULT 0,
+    [TypeID] bigint NOT NULL DEFAULT 0,
     [IsAutoComplete] int NOT NULL DEFAULT 0,
     [Active] int NOT NULL DEFAULT 1
 )
@@ -2718,6 +2719,7 @@ CREATE TABLE [SyncConfigProcess] (
     [RunModeId] bigint NOT NULL DEFAULT 0,
     [SequenceNo] int NOT NULL DEFAULT 0,
     [MethodName] nvarchar(255) NULL,
+    [GUID] uniqueidentifier NOT NULL DEFAULT (NEWID()),
     [LastUpdated] datetime NULL
 )
 GO
