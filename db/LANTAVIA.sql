@@ -58,6 +58,14 @@ CREATE TABLE [Param] (
     [NumField7] decimal(18,6) NULL, [NumField8] decimal(18,6) NULL, [NumField9] decimal(18,6) NULL,
     [NumField10] decimal(18,6) NULL, [NumField11] decimal(18,6) NULL, [NumField12] decimal(18,6) NULL,
     [NumField13] decimal(18,6) NULL,
+    [NumField14] decimal(18,6) NULL, [NumField15] decimal(18,6) NULL, [NumField16] decimal(18,6) NULL,
+    [NumField17] decimal(18,6) NULL, [NumField18] decimal(18,6) NULL, [NumField19] decimal(18,6) NULL,
+    [NumField20] decimal(18,6) NULL, [NumField21] decimal(18,6) NULL, [NumField22] decimal(18,6) NULL,
+    [NumField23] decimal(18,6) NULL, [NumField24] decimal(18,6) NULL, [NumField25] decimal(18,6) NULL,
+    [NumField26] decimal(18,6) NULL, [NumField27] decimal(18,6) NULL, [NumField28] decimal(18,6) NULL,
+    [NumField29] decimal(18,6) NULL, [NumField30] decimal(18,6) NULL, [NumField31] decimal(18,6) NULL,
+    [NumField32] decimal(18,6) NULL, [NumField33] decimal(18,6) NULL, [NumField34] decimal(18,6) NULL,
+    [NumField35] decimal(18,6) NULL, [NumField36] decimal(18,6) NULL, [NumField37] decimal(18,6) NULL,
     [FlagField1] int NULL, [FlagField2] int NULL, [FlagField3] int NULL, [FlagField4] int NULL,
     [FlagField5] int NULL, [FlagField6] int NULL, [FlagField7] int NULL, [FlagField8] int NULL,
     [FlagField9] int NULL, [FlagField10] int NULL,
@@ -66,7 +74,8 @@ CREATE TABLE [Param] (
     [TextField7] nvarchar(255) NULL, [TextField8] nvarchar(255) NULL, [TextField9] nvarchar(255) NULL,
     [TextField10] nvarchar(255) NULL, [TextField11] nvarchar(255) NULL, [TextField12] nvarchar(255) NULL,
     [TextField13] nvarchar(255) NULL, [TextField14] nvarchar(255) NULL, [TextField15] nvarchar(255) NULL,
-    [TextField21] nvarchar(255) NULL,
+    [TextField16] nvarchar(255) NULL, [TextField17] nvarchar(255) NULL, [TextField18] nvarchar(255) NULL,
+    [TextField19] nvarchar(255) NULL, [TextField20] nvarchar(255) NULL, [TextField21] nvarchar(255) NULL,
     [RowBackColour] nvarchar(50) NULL,
     [GUID] uniqueidentifier NULL,
     [UpdateDateTimeOffset] datetimeoffset NULL,
@@ -901,6 +910,7 @@ CREATE TABLE [MFG_WorkCentre] (
     [OverheadPerc] decimal(18,6) NOT NULL DEFAULT 0,
     [Offsite] int NOT NULL DEFAULT 0,
     [ReportSequence] int NOT NULL DEFAULT 0,
+    [TypeID] bigint NOT NULL DEFAULT 0,
     [IsAutoComplete] int NOT NULL DEFAULT 0,
     [Active] int NOT NULL DEFAULT 1
 )
@@ -2718,6 +2728,7 @@ CREATE TABLE [SyncConfigProcess] (
     [RunModeId] bigint NOT NULL DEFAULT 0,
     [SequenceNo] int NOT NULL DEFAULT 0,
     [MethodName] nvarchar(255) NULL,
+    [GUID] uniqueidentifier NOT NULL DEFAULT (NEWID()),
     [LastUpdated] datetime NULL
 )
 GO
@@ -2940,6 +2951,193 @@ INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmPromotionPrice_5', 
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmPromotionPrice_6', 'The alternative items entered will be removed. Continue?')
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmPromotionPrice_12', 'A product style cannot be given on a line that already has a product or a product group.')
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmRounding_1', 'Please choose a rounding direction for every digit.')
+GO
+
+-- The status and type lists that 004 looks up by their enum value (clsParamVar.GetID / GetEnum
+-- search NumField1, the list's enum column): each member of the list's enum, its number in
+-- NumField1 and in Code; and the rows that lists above and below lack (customer order statuses,
+-- record lock types), found by NumField1 alone.
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('STOCK_ORDER_STATUS', '1', 'Entered', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('STOCK_ORDER_STATUS', '2', 'Receipted', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('STOCK_ORDER_STATUS', '3', 'Cancelled', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('STOCK_ORDER_STATUS', '4', 'Part received', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('STOCK_ORDER_STATUS', '5', 'Exception', 5)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('STOCK_ORDER_STATUS', '6', 'On hold', 6)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('STOCK_ORDER_FIN_STATUS', '1', 'Entered', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('STOCK_ORDER_FIN_STATUS', '2', 'Priced', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('STOCK_ORDER_FIN_STATUS', '3', 'Ready to invoice', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('STOCK_ORDER_FIN_STATUS', '4', 'Pre invoice', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('STOCK_ORDER_FIN_STATUS', '5', 'Invoiced', 5)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('STOCK_ORDER_FIN_STATUS', '6', 'Cancelled', 6)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('STOCK_ORDER_FIN_STATUS', '7', 'Processed', 7)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('STOCK_ORDER_FIN_STATUS', '8', 'Non invoiceable', 8)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CONSIGN_FIN_STATUS', '-1', 'Cancelled', -1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CONSIGN_FIN_STATUS', '0', 'Entered', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CONSIGN_FIN_STATUS', '1', 'Priced', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CONSIGN_FIN_STATUS', '2', 'Quoted', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CONSIGN_FIN_STATUS', '3', 'Ready', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CONSIGN_FIN_STATUS', '4', 'Pre invoice', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CONSIGN_FIN_STATUS', '5', 'Invoiced', 5)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CONSIGN_FIN_STATUS', '6', 'Completed', 6)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('SALES_ORDER_PHYSICAL_STATUS', '1', 'Entered', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('SALES_ORDER_PHYSICAL_STATUS', '2', 'Confirmed', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('SALES_ORDER_PHYSICAL_STATUS', '3', 'Pick job generated', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('SALES_ORDER_PHYSICAL_STATUS', '4', 'Part picked', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('SALES_ORDER_PHYSICAL_STATUS', '5', 'Picked', 5)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('SALES_ORDER_PHYSICAL_STATUS', '6', 'Despatched', 6)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('SALES_ORDER_PHYSICAL_STATUS', '7', 'Delivered', 7)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('SALES_ORDER_PHYSICAL_STATUS', '8', 'Cancelled', 8)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('SALES_ORDER_PHYSICAL_STATUS', '9', 'Forecast', 9)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('SALES_ORDER_PHYSICAL_STATUS', '10', 'In transit', 10)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('VEHICLE_STATUS', '0', 'Purchase', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('VEHICLE_STATUS', '1', 'Available', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('VEHICLE_STATUS', '2', 'Reserved', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('VEHICLE_STATUS', '3', 'Unavailable', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('VEHICLE_STATUS', '4', 'Repair', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('VEHICLE_STATUS', '6', 'Stolen', 6)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('VEHICLE_STATUS', '8', 'Retired', 8)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('VEHICLE_STATUS', '9', 'Sold', 9)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('VEHICLE_STATUS', '12', 'On road', 12)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MFG_JOB_STATUS', '-1', 'Cancelled', -1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MFG_JOB_STATUS', '1', 'Entered', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MFG_JOB_STATUS', '2', 'Scheduled', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MFG_JOB_STATUS', '3', 'In progress', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MFG_JOB_STATUS', '4', 'On hold', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MFG_JOB_STATUS', '5', 'Completed', 5)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MFG_JOB_STATUS', '6', 'Forecast', 6)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MASTER_BATCH_STATUS', '-1', 'Cancelled', -1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MASTER_BATCH_STATUS', '1', 'Forecast', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MASTER_BATCH_STATUS', '2', 'Scheduled', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MASTER_BATCH_STATUS', '3', 'In progress', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MASTER_BATCH_STATUS', '4', 'Completed', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MASTER_BATCH_STATUS', '6', 'Proposed', 6)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MASTER_BATCH_STATUS', '7', 'Forecast proposed', 7)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PURCHASE_ORDER_STATUS', '1', 'Entered', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PURCHASE_ORDER_STATUS', '2', 'Receipted', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PURCHASE_ORDER_STATUS', '3', 'Cancelled', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PURCHASE_ORDER_STATUS', '4', 'Authorised', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PURCHASE_ORDER_STATUS', '5', 'Forecast', 5)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PURCHASE_ORDER_STATUS', '6', 'Part received', 6)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PURCHASE_ORDER_TYPE', '1', 'Stock order', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PURCHASE_ORDER_TYPE', '2', 'Sundry order', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PURCHASE_ORDER_TYPE', '3', 'Lab test', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PURCHASE_ORDER_TYPE', '4', 'Works', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PURCHASE_ORDER_TYPE', '5', 'Repair', 5)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PURCHASE_ORDER_TYPE', '6', 'Special', 6)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PURCHASE_ORDER_TYPE', '7', 'Indirect materials', 7)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PURCHASE_ORDER_TYPE', '8', 'Indirect special', 8)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PURCHASE_ORDER_TYPE', '9', 'Indent', 9)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PURCHASE_ORDER_TYPE', '10', 'Stock transfer', 10)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('UOM_TYPE', '0', 'Unknown', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('UOM_TYPE', '1', 'Pallet', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('UOM_TYPE', '2', 'Kilogram', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('UOM_TYPE', '3', 'Litres', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('UOM_TYPE', '4', 'Cubic', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('UOM_TYPE', '5', 'Gram', 5)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('UOM_TYPE', '6', 'Milligram', 6)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('UOM_TYPE', '7', 'Kilo joule', 7)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('UOM_TYPE', '8', 'Metres', 8)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('UOM_TYPE', '9', 'Square metres', 9)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('UOM_TYPE', '10', 'Pallet spaces', 10)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('UOM_TYPE', '11', 'Half pallet', 11)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('UOM_TYPE', '12', 'Line', 12)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('UOM_TYPE', '13', 'Count', 13)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('UOM_TYPE', '14', 'Kilolitres', 14)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('UOM_TYPE', '15', 'Tonne', 15)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('UOM_TYPE', '16', 'IBC', 16)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('WMS_BIN_LOCATION_TYPE', '1', 'Receipt', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('WMS_BIN_LOCATION_TYPE', '2', 'Dispatch', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('WMS_BIN_LOCATION_TYPE', '3', 'Storage', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('WMS_BIN_LOCATION_TYPE', '4', 'Transit', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('WMS_BIN_LOCATION_TYPE', '5', 'Work in progress', 5)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('WMS_BIN_LOCATION_TYPE', '6', 'Cross dock', 6)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('WMS_BIN_LOCATION_TYPE', '7', 'Drop ship', 7)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PREDELIVERY_CONFIRM_RESULT', '0', 'Unknown', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PREDELIVERY_CONFIRM_RESULT', '1', 'Date confirmed', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PREDELIVERY_CONFIRM_RESULT', '2', 'Expecting return call', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PREDELIVERY_CONFIRM_RESULT', '3', 'Message left', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PREDELIVERY_CONFIRM_RESULT', '4', 'Call again today', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PREDELIVERY_CONFIRM_RESULT', '5', 'Call again tomorrow', 5)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PREDELIVERY_CONFIRM_RESULT', '6', 'Call again next week', 6)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PREDELIVERY_CONFIRM_RESULT', '9', 'Do not deliver', 9)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PREDELIVERY_CONFIRM_RESULT', '10', 'Details sent by email', 10)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PREDELIVERY_CONFIRM_RESULT', '11', 'Details sent by SMS', 11)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PREDELIVERY_CONFIRM_RESULT', '99', 'Unreachable', 99)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('ODOMETER_READ_TYPE', '1', 'Initial', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('ODOMETER_READ_TYPE', '2', 'Vehicle reading', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('ODOMETER_READ_TYPE', '3', 'Fuel transaction', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('ODOMETER_READ_TYPE', '4', 'Manifest', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('ODOMETER_READ_TYPE', '5', 'Job start', 5)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('ODOMETER_READ_TYPE', '6', 'Job end', 6)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('ODOMETER_READ_TYPE', '7', 'Tyre inspection', 7)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('ODOMETER_READ_TYPE', '8', 'Tyre on', 8)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('ODOMETER_READ_TYPE', '9', 'Tyre off', 9)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('ODOMETER_READ_TYPE', '10', 'Sales order', 10)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('ODOMETER_READ_TYPE', '11', 'Odometer install', 11)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('ODOMETER_READ_TYPE', '12', 'Odometer retire', 12)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('ODOMETER_READ_TYPE', '13', 'Import', 13)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BARCODE_SCAN_ACTION', '1', 'Onto manifest', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BARCODE_SCAN_ACTION', '3', 'Into depot', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BARCODE_SCAN_ACTION', '4', 'Audit scan', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BARCODE_SCAN_ACTION', '5', 'Inbound scan', 5)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BARCODE_SCAN_ACTION', '6', 'Delivery', 6)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BARCODE_SCAN_ACTION', '7', 'Remove', 7)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BARCODE_SCAN_ACTION', '8', 'Not delivered', 8)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BARCODE_SCAN_ACTION', '9', 'Picked up', 9)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BARCODE_SCAN_ACTION', '10', 'Not picked up', 10)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BARCODE_SCAN_ACTION', '11', 'On board for delivery', 11)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BARCODE_SCAN_ACTION', '12', 'Cust despatch', 12)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BARCODE_SCAN_ACTION', '13', 'Consignment note scan', 13)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BARCODE_SCAN_ACTION', '14', 'Onto transport package', 14)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BARCODE_SCAN_ACTION', '15', 'Remove from transport package', 15)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('POS_ATTRIBUTE_REFERENCE', '1', 'POS screen', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('POS_ATTRIBUTE_REFERENCE', '2', 'POS group', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('POS_ATTRIBUTE_REFERENCE', '3', 'POS product', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('POS_ATTRIBUTE_REFERENCE', '4', 'POS function', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('POS_ATTRIBUTE_REFERENCE', '5', 'POS product group', 5)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('POS_ATTRIBUTE_REFERENCE', '6', 'POS grid', 6)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('POS_ATTRIBUTE_REFERENCE', '7', 'POS label', 7)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('POS_ATTRIBUTE_REFERENCE', '8', 'POS image', 8)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('POS_ATTRIBUTE_REFERENCE', '9', 'POS textbox', 9)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('POS_ATTRIBUTE_REFERENCE', '10', 'POS tree list', 10)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PACKAGE_AUDIT_SOURCE', '1', 'Exe', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PACKAGE_AUDIT_SOURCE', '2', 'Server', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PACKAGE_AUDIT_SOURCE', '3', 'Web', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PACKAGE_AUDIT_SOURCE', '4', 'Web api', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PACKAGE_AUDIT_SOURCE', '5', 'Mobility', 5)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PACKAGE_AUDIT_ACTION', '1', 'Entry', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PACKAGE_AUDIT_ACTION', '2', 'Add consignment', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PACKAGE_AUDIT_ACTION', '3', 'Remove consignment', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PACKAGE_AUDIT_ACTION', '4', 'Deconstruct', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PALLET_TRACK_REFERENCE_TYPE', '1', 'Sales order', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PALLET_TRACK_REFERENCE_TYPE', '2', 'Purchase order', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('FREIGHT_DIMENSION_TYPE', '1', 'Items', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('FREIGHT_DIMENSION_TYPE', '2', 'Pallets', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('FREIGHT_DIMENSION_TYPE', '3', 'Cubic', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('FREIGHT_DIMENSION_TYPE', '4', 'Weight', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('FREIGHT_DIMENSION_TYPE', '5', 'Height', 5)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('FREIGHT_DIMENSION_TYPE', '6', 'Length', 6)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('FREIGHT_DIMENSION_TYPE', '7', 'Width', 7)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_PHYSICAL_STATUS', '15', 'Open original', 15)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_PHYSICAL_STATUS', '19', 'Allocated', 19)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_PHYSICAL_STATUS', '20', 'Partially allocated', 20)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_PHYSICAL_STATUS', '21', 'Import deferred', 21)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_PHYSICAL_STATUS', '24', 'Awaiting transfer', 24)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_PHYSICAL_STATUS', '26', 'Picked auto complete', 26)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_PHYSICAL_STATUS', '29', 'Completed', 29)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_PHYSICAL_STATUS', '30', 'Started', 30)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_PHYSICAL_STATUS', '33', 'Ready to despatch', 33)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('RECORD_LOCK_TYPE', '1', 'Consignment', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('RECORD_LOCK_TYPE', '7', 'Manifest', 7)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('RECORD_LOCK_TYPE', '9', 'Sender receiver', 9)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('RECORD_LOCK_TYPE', '33', 'Customer order', 33)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('RECORD_LOCK_TYPE', '59', 'Stock order', 59)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('RECORD_LOCK_TYPE', '91', 'Sales order', 91)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('RECORD_LOCK_TYPE', '95', 'Work centre', 95)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('RECORD_LOCK_TYPE', '105', 'Batch card', 105)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('RECORD_LOCK_TYPE', '155', 'Master batch', 155)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('RECORD_LOCK_TYPE', '177', 'Work centre scheduling', 177)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('RECORD_LOCK_TYPE', '246', 'Purchase order cost update', 246)
 GO
 
 -- ---------------------------------------------------------------- Grid configurations of the listings and grids the jobs open
@@ -11278,6 +11476,9 @@ CREATE TABLE [Support_Notes] (
     [PriorityID] bigint NOT NULL DEFAULT 0,
     [ClassID] bigint NOT NULL DEFAULT 0,
     [StatusID] bigint NOT NULL DEFAULT 0,
+    [CodeID] bigint NOT NULL DEFAULT 0,
+    [ProgressionStatusID] bigint NOT NULL DEFAULT 0,
+    [SupplierID] bigint NOT NULL DEFAULT 0,
     [FinStatusID] bigint NOT NULL DEFAULT 0,
     [ModDescription] nvarchar(max) NULL,
     [ModDetailDescription] nvarchar(max) NULL,
