@@ -159,7 +159,7 @@ Friend Class frmMenu
             Case "mnulogviewer"
                 frmScreen = New LogSystem.frmLogViewer
             Case Else
-                If frmBrowseListing.Queries.ContainsKey(sMenuName) Then Return New frmBrowseListing(sMenuName)
+                If frmBrowseListing.Queries.ContainsKey(sName) Then Return New frmBrowseListing(sName)
         End Select
         If frmScreen Is Nothing Then Return Nothing
 
