@@ -38,11 +38,8 @@ Public Class ClientTests
 
     <Fact>
     Public Sub Menu_OpensOnlyWhatTheUsersFunctionGroupsAllow()
-        Dim sHash As String = "clerk" & ChrW(&HFD) & "pw"
-        Assert.True(New CommonLibrary.Encryption("CommonLibrary.Encryption").HashText(sHash))
+        AddUser("clerk", "pw", 1)
         With gtypConnection.dbcConnector
-            Assert.True(.ExecSQL("INSERT INTO [User] ([Username], [Active], [PasswordHash], [RestrictWarehouses]) VALUES (@Username, 1, @Hash, 0)",
-                                 New Hashtable From {{"@Username", "clerk"}, {"@Hash", sHash}}))
             Assert.True(.ExecSQL("INSERT INTO [UserGroup] ([Code]) VALUES ('CLERKS')"))
             Assert.True(.ExecSQL("INSERT INTO [FunctionGroup] ([Code]) VALUES ('USERS')"))
             Assert.True(.ExecSQL("INSERT INTO [Function] ([Code]) VALUES ('mnuUserListing')"))
@@ -78,6 +75,14 @@ Public Class ClientTests
             Assert.DoesNotContain("second entry", lstShown())
             frmLog.Close()
         End Using
+    End Sub
+
+    ''' <summary>A user as the user screen stores one: its password hashed with the username.</summary>
+    Private Shared Sub AddUser(ByVal sUsername As String, ByVal sPassword As String, ByVal iActive As Integer)
+        Dim sHash As String = sUsername & ChrW(&HFD) & sPassword
+        Assert.True(New CommonLibrary.Encryption("CommonLibrary.Encryption").HashText(sHash))
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [User] ([Username], [Active], [PasswordHash], [RestrictWarehouses]) VALUES (@Username, @Active, @Hash, 0)",
+                                                        New Hashtable From {{"@Username", sUsername}, {"@Active", iActive}, {"@Hash", sHash}}))
     End Sub
 
     ''' <summary>Runs acnForm once on the first shown form of type T (a modal dialog the code under test opens).</summary>
@@ -117,10 +122,7 @@ Public Class ClientTests
 
     <Fact>
     Public Sub Login_RefusesAnInactiveUser()
-        Dim sHash As String = "leaver" & ChrW(&HFD) & "pw"
-        Assert.True(New CommonLibrary.Encryption("CommonLibrary.Encryption").HashText(sHash))
-        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [User] ([Username], [Active], [PasswordHash], [RestrictWarehouses]) VALUES (@Username, 0, @Hash, 0)",
-                                                        New Hashtable From {{"@Username", "leaver"}, {"@Hash", sHash}}))
+        AddUser("leaver", "pw", 0)
         Dim iShown As Integer = 0
         ' Each showing of the login is answered once: the inactive user's name and password, then Cancel.
         Dim hndIdle As EventHandler = Sub()
