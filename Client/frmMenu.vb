@@ -99,8 +99,8 @@ Friend Class frmMenu
 
     ''' <summary>
     ''' A new instance of the screen a menu or listbox name stands for, in the mode its name ends
-    ''' with (_entry/mnuadd, _edit/mnuedit, _view/mnuview, listbox, listing); Nothing for a name
-    ''' whose screen this program does not hold.
+    ''' with (_entry/mnuadd, _edit/mnuedit, _view/mnuview, listbox, listing); for a lookup's browse
+    ''' name whose listing this program does not hold, frmBrowseListing; Nothing for any other name.
     ''' </summary>
     Public Function GetForm(ByVal sName As String) As Form
         Dim frmScreen As Form = Nothing
