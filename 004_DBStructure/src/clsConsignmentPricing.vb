@@ -155,7 +155,7 @@ FuntionExit:
         Dim objTransportPricing As clsConsignmentPricing
 
         Try
-            objTransportPricing = New clsConsignmentPricing(Me._typConnection.chlHandler)
+            objTransportPricing = New clsConsignmentPricing(Me._typConnection)
             If Not IsNothing(objTransportPricing) Then
                 bReturn = objTransportPricing.Calculate(typConsignment)
             End If

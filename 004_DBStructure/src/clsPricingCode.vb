@@ -97,8 +97,8 @@ Public Class clsPricingCode
 			' Two-step lookup. The enum value is matched against SpecialCode of
 			' INTERNAL_PRICING_CODE to get that row's ID.
 			Dim internalID As Long = clsParamVar.GetID(typConnection, "INTERNAL_PRICING_CODE", CInt(eInternalPricingCode), ReturnTypes.NumField1, False)
-			' Then finds the PRICING_CODE row whose NumField1 holds that internal code ID.
-			lReturn = clsParamVar.GetID(typConnection, "PRICING_CODE", CInt(internalID), ReturnTypes.NumField1, False)
+			' Then finds the PRICING_CODE row whose NumField10 holds that internal code ID.
+			lReturn = clsParamVar.GetID(typConnection, "PRICING_CODE", CInt(internalID), ReturnTypes.NumField10, False)
 		Catch ex As Exception
 			typConnection.chlHandler.Err_Handler(msthis, ex, MsgBoxStyle.Critical)
 		End Try
@@ -256,9 +256,9 @@ Public Class clsPricingCode
 			' IDs below 1 give 0 without any lookup.
 			If lPricingCodeID < 1 Then Exit Try
 
-			' Reverse of the lookup by internal code. NumField1 of the pricing code row is the
+			' Reverse of the lookup by internal code. NumField10 of the pricing code row is the
 			' INTERNAL_PRICING_CODE ID.
-			Dim lInternalCodeTypeID As Long = Val(clsParamVar.GetValue(typConnection, "PRICING_CODE", ReturnTypes.ID, lPricingCodeID, ReturnTypes.NumField1, False, False))
+			Dim lInternalCodeTypeID As Long = Val(clsParamVar.GetValue(typConnection, "PRICING_CODE", ReturnTypes.ID, lPricingCodeID, ReturnTypes.NumField10, False, False))
 			' SpecialCode of that internal row holds the enum value.
 			eResult = Val(clsParamVar.GetValue(typConnection, "INTERNAL_PRICING_CODE", ReturnTypes.ID, lInternalCodeTypeID, ReturnTypes.Code, False, False))
 		Catch ex As Exception
