@@ -334,7 +334,7 @@ Partial Public Class clsConsignment : Implements iGetDetails
 
       Dim sSQL As New StringBuilder
       sSQL.AppendLine("INSERT INTO ServerQueue ([ReferenceTypeEnum], [ReferenceID], [UserID], [LogWhen], [ActionEnum])")
-      sSQL.AppendLine(String.Format(" SELECT DISTINCT {0} AS ReferenceTypeEnum ", Val(eServerQueueReferenceType.CustomerOrder)))
+      sSQL.AppendLine(String.Format(" SELECT DISTINCT {0} AS ReferenceTypeEnum ", Val(eServerQueueReferenceType.Consignment)))
       sSQL.AppendLine(", TMS_Consignment.ID ")
       sSQL.AppendLine(String.Format(", {0} AS UserID", typConnection.chlHandler.UserID))
       sSQL.AppendLine(", GETDATE() AS LogWhen ")

@@ -222,6 +222,8 @@ Public MustInherit Class clsDBConnector
     Private Function Execute(ByVal sSQL As String, ByVal htParameters As Hashtable, Optional ByVal eDbType As DbType? = Nothing, Optional ByVal eSqlDbType As SqlDbType? = Nothing) As Boolean
         SyncLock _objLock
             Try
+                ' An empty statement (a caller's own check refused to build it) is no success.
+                If String.IsNullOrWhiteSpace(sSQL) Then Throw New ArgumentException("The statement is empty.")
                 Using cmdCommand As DbCommand = CreateCommand(sSQL, htParameters, eDbType, eSqlDbType)
                     cmdCommand.ExecuteNonQuery()
                 End Using

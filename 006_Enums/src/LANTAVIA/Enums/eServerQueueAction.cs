@@ -14,7 +14,7 @@ namespace LANTAVIA.Enums
         ReceiptNew = 5,
         CustomerOrderBulkPick = 6,
         CustomerOrderBulkPick_Consolidated = 7,
-        Create = 8,
+        Create = 1, // a consignment to reprice, as clsConsignment.QueueForReprice queues it
         Update = 9,
         // Names the callers use for the members above: a pick that ships what it picked, and
         // the despatch entry queued after it.
