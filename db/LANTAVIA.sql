@@ -1156,14 +1156,14 @@ CREATE TABLE [TMS_Subcontractor] (
     [ConnoteNumberStartAt] bigint NOT NULL DEFAULT 0,
     [RequiresPackageWeight] int NOT NULL DEFAULT 0,
     [ServiceCodeID] bigint NOT NULL DEFAULT 0,
-    [PostagePaid] int NOT NULL DEFAULT 0,
+    [PostagePaid] bit NOT NULL DEFAULT 0,
     [DoNotAutoPrintLabels] int NOT NULL DEFAULT 0,
     [LabelPrinterName] nvarchar(255) NULL,
-    [ImportConsignmentCost] int NOT NULL DEFAULT 0,
+    [ImportConsignmentCost] bit NOT NULL DEFAULT 0,
     [APITypeID] bigint NOT NULL DEFAULT 0,
     [AccountNumber] nvarchar(255) NULL,
     [TrackAndTraceURL] nvarchar(255) NULL,
-    [UseOwnLabels] int NOT NULL DEFAULT 0
+    [UseOwnLabels] bit NOT NULL DEFAULT 0
 )
 GO
 
@@ -1727,7 +1727,8 @@ CREATE TABLE [Creditor] (
     [TermsID] bigint NOT NULL DEFAULT 0,
     [PaymentTypeID] bigint NOT NULL DEFAULT 0,
     [CreditorGroupID] bigint NOT NULL DEFAULT 0,
-    [CurrentBalance] decimal(18,6) NOT NULL DEFAULT 0
+    [CurrentBalance] decimal(18,6) NOT NULL DEFAULT 0,
+    [Active] int NOT NULL DEFAULT 1
 )
 GO
 
@@ -5039,8 +5040,7 @@ CREATE TABLE [TMS_SubcontractorZoneLine] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [SubcontractorZoneID] bigint NOT NULL DEFAULT 0,
     [PostCodeID] bigint NOT NULL DEFAULT 0,
-    [DepotCode] nvarchar(255) NOT NULL DEFAULT '',
-    [SubcontractorID] bigint NOT NULL DEFAULT 0
+    [DepotCode] nvarchar(255) NOT NULL DEFAULT ''
 )
 GO
 
@@ -5875,6 +5875,46 @@ CREATE TABLE [WMS_WHArea_ML] (
     [AreaCode] nvarchar(255) NOT NULL DEFAULT '',
     [Description] nvarchar(255) NOT NULL DEFAULT ''
 )
+GO
+
+-- Transport pricing and costing (clsTransportMainPricing, clsTransportMainCosting). A pricing code
+-- (PRICING_CODE) names its tables in NumField1 to NumField9 and NumField11 to NumField13 (slots 1
+-- to 12; each a PRICING_TABLE row, whose NumField1 is its PRICING_TABLE_TYPE_ENUM row, whose
+-- NumField1 is the enumPricingTableType value) and its internal code in NumField10 (an
+-- INTERNAL_PRICING_CODE row: the enumInternalPricingCode value in NumField1 and in Code);
+-- FlagField1 1 prices by quantity breaks, TextField3 is the enumPricingType. GENERAL prices
+-- freight by customer (IPC_GENERAL, the code a consignment is priced by when the client preference
+-- TMS_MAIN_PRICING_CODE names none), TRANSPORT_DEFAULT costs it by subcontractor
+-- (TransportDefault, the costing code when TMS_MAIN_COSTING_CODE names none); their rates are
+-- entered as price cards (PricingHeader, PricingEffectiveDate, PricingQuantityBreak).
+-- SUBCON_COST_CALC_METHOD lists the subcontractors' cost methods (eSubcontractorCostCalculationMethod).
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INTERNAL_PRICING_CODE', '100', 'General freight', 100)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INTERNAL_PRICING_CODE', '1001', 'Cubic metre conversion', 1001)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INTERNAL_PRICING_CODE', '1020', 'Fuel levy', 1020)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INTERNAL_PRICING_CODE', '4530', 'Onforwarding cubic', 4530)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INTERNAL_PRICING_CODE', '4540', 'Transport default costing', 4540)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INTERNAL_PRICING_CODE', '4549', 'Costs using the basic freight matrix', 4549)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INTERNAL_PRICING_CODE', '4550', 'Costing percent of total', 4550)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INTERNAL_PRICING_CODE', '4551', 'Costs using the contractor', 4551)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INTERNAL_PRICING_CODE', '4552', 'Minimum cost on zone', 4552)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INTERNAL_PRICING_CODE', '4553', 'Contractor onforwarding', 4553)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INTERNAL_PRICING_CODE', '4554', 'Contractor onforwarding minimum', 4554)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '1', 'Customer', 1, 'Customer')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '18', 'Subcontractor', 18, 'Subcontractor')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) SELECT 'PRICING_TABLE', 'DEBTOR', 'Customer', [ID] FROM [Param] WHERE [Param] = 'PRICING_TABLE_TYPE_ENUM' AND [Code] = '1'
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) SELECT 'PRICING_TABLE', 'SUBCONTRACTOR', 'Subcontractor', [ID] FROM [Param] WHERE [Param] = 'PRICING_TABLE_TYPE_ENUM' AND [Code] = '18'
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [NumField3], [NumField4], [NumField5], [NumField6], [NumField7], [NumField8], [NumField9], [NumField10], [NumField11], [NumField12], [NumField13], [FlagField1], [FlagField2], [FlagField3], [FlagField4], [FlagField5], [TextField3])
+    SELECT 'PRICING_CODE', 'GENERAL', 'General freight', T.[ID], 0, 0, 0, 0, 0, 0, 0, 0, I.[ID], 0, 0, 0, 1, 0, 0, 0, 0, '0' FROM [Param] AS T, [Param] AS I
+    WHERE T.[Param] = 'PRICING_TABLE' AND T.[Code] = 'DEBTOR' AND I.[Param] = 'INTERNAL_PRICING_CODE' AND I.[Code] = '100'
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [NumField3], [NumField4], [NumField5], [NumField6], [NumField7], [NumField8], [NumField9], [NumField10], [NumField11], [NumField12], [NumField13], [FlagField1], [FlagField2], [FlagField3], [FlagField4], [FlagField5], [TextField3])
+    SELECT 'PRICING_CODE', 'TRANSPORT_DEFAULT', 'Transport default costing', T.[ID], 0, 0, 0, 0, 0, 0, 0, 0, I.[ID], 0, 0, 0, 1, 0, 0, 0, 0, '100' FROM [Param] AS T, [Param] AS I
+    WHERE T.[Param] = 'PRICING_TABLE' AND T.[Code] = 'SUBCONTRACTOR' AND I.[Param] = 'INTERNAL_PRICING_CODE' AND I.[Code] = '4540'
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('SUBCON_COST_CALC_METHOD', 'ROUTE', 'Route code', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('SUBCON_COST_CALC_METHOD', 'PROPORTIONAL', 'Proportional', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('SUBCON_COST_CALC_METHOD', 'PIECE_RATE', 'Piece rate', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('SUBCON_COST_CALC_METHOD', 'STANDARD', 'Standard', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('SUBCON_COST_CALC_METHOD', 'COMMISSION', 'Freight charge by commission rate', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('SUBCON_COST_CALC_METHOD', 'PIECE_FREIGHT', 'Piece rate charges plus freight', 5)
 GO
 
 -- Warehouse: stock, bins, orders
