@@ -178,15 +178,15 @@ Partial Public Class clsTMS_Manifest
             End If
             datManifest = typConnection.dbcConnector.GetDataSet(sSQL)
 
-            ' Every caller in this class treats True from DatasetIsEmpty as "rows returned". Here
-            ' that means an unpaired Proposed line still exists. Queue runs with suppressed
+            ' False from DatasetIsEmpty means rows came back: here an unpaired Proposed line still
+            ' exists. Queue runs with suppressed
             ' messages log it and return True without changing anything. Interactive runs show the
             ' message and return False.
             Select Case typConnection.dbcConnector.DatasetIsEmpty(datManifest)
                 Case TrueFalseErrorType.Error_Occured
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name,
                                                         typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
-                Case TrueFalseErrorType.True
+                Case TrueFalseErrorType.False
                     If typConnection.chlHandler.SuppressMessages Then
                         typConnection.chlHandler.LogError(
                             System.Reflection.MethodInfo.GetCurrentMethod.Name,
@@ -388,7 +388,7 @@ Partial Public Class clsTMS_Manifest
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name,
                                                         typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                     Return True 'Return locked
-                Case TrueFalseErrorType.True
+                Case TrueFalseErrorType.False
                     typRecordLock = clsRecordLock.Populate_RecordLock(datRecords, typConnection)
                     lUserID = typRecordLock.UserID
                     sExistUser = clsRecordLock.GetUserName(lUserID, typConnection)
@@ -445,6 +445,7 @@ Partial Public Class clsTMS_Manifest
             sCurrentStatus = clsParamVar.GetValue(typConnection, "MANIFEST_STATUS", ReturnTypes.ID, e_ManifestStatus.ManifestInTransit, ReturnTypes.Description, False,
                                                                 False)
 
+            If _typManifestDefaults Is Nothing Then _typManifestDefaults = New clsDefaultValueVar(typConnection, "MANIFEST")
             ' Any setting other than No, including an empty value, requires a vehicle type.
             If _typManifestDefaults.GetValue_DefaultValue("REQUIRE_VEHICLE_TYPE") <> clsYesNoVar.No(typConnection) Then
                 If typManifest.VehicleTypeID = 0 Then
@@ -525,7 +526,7 @@ Partial Public Class clsTMS_Manifest
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name,
                                                         typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                     Return False
-                Case TrueFalseErrorType.True
+                Case TrueFalseErrorType.False
                     Return True
                 Case Else
                     Return False
@@ -562,7 +563,7 @@ Partial Public Class clsTMS_Manifest
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name,
                                                         typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                     Return False
-                Case TrueFalseErrorType.True
+                Case TrueFalseErrorType.False
                     Return False
                 Case Else
                     Return True
@@ -610,7 +611,7 @@ Partial Public Class clsTMS_Manifest
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name,
                                                         typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                     Return True
-                Case TrueFalseErrorType.True
+                Case TrueFalseErrorType.False
                     Return True
                 Case Else
                     Return False
