@@ -6,7 +6,9 @@ Imports LANTAVIA.Enums
 ''' <summary>
 ''' Transport (job 24) on the stand-in: a consignment booked through the program's save, numbered
 ''' and read back, arrives at its depot and is split into its items, which go onto a new linehaul
-''' manifest; both are read back.
+''' manifest; both are read back. A consignment of two lines is priced from its customer's price
+''' card and costed for its carrier on the seed's pricing and costing codes; a proof of pickup is
+''' recorded.
 ''' </summary>
 Public Class TransportJobTests
 
@@ -82,4 +84,105 @@ Public Class TransportJobTests
         Assert.True(sMessages = "", sMessages)
     End Sub
 
+    ''' <summary>The client's start on a new database of this name, with no messages shown.</summary>
+    Private Shared Sub StartOnNewDatabase(ByVal sDatabase As String)
+        Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
+        For Each sFile As String In {".sqlite", ".sqlite-wal", ".sqlite-shm"}
+            File.Delete(Path.Combine(Environment.CurrentDirectory, sDatabase & sFile))
+        Next
+        Dim typServerInfo As New IniFile.cls_ServerInfo
+        typServerInfo.Databases.Add(New IniFile.cls_Database With {.ClientIPAddress = "127.0.0.1", .DatabaseName = sDatabase})
+        Assert.True(New IniFile.Processor(New CentralHandlerLibrary.Handler("Test", True, 0, False, "", "")).WriteIniFile(typServerInfo))
+        Assert.True(Mod_Start.Initialise())
+        gchlHandler.SuppressMessages = True
+        gchlHandler.GetMessageHistory()
+    End Sub
+
+    Private Shared Function Exec(ByVal sSQL As String, Optional ByVal htbParams As Hashtable = Nothing) As Long
+        Assert.True(gtypConnection.dbcConnector.ExecSQL(sSQL, htbParams), sSQL)
+        Return gtypConnection.dbcConnector.Identity
+    End Function
+
+    ''' <summary>
+    ''' A price card on the seed's pricing code sCode for the value lValue of its first table: one
+    ''' rate a unit (a kilogram, an item) from quantity 0.
+    ''' </summary>
+    Private Shared Sub AddPriceCard(ByVal sCode As String, ByVal lValue As Long, ByVal decRate As Decimal)
+        Dim lHeaderID As Long = Exec("INSERT INTO [PricingHeader] ([PricingCodeID], [PricingTableID_1]) SELECT [ID], @Value FROM [Param] WHERE [Param] = 'PRICING_CODE' AND [Code] = @Code",
+                                     New Hashtable From {{"@Code", sCode}, {"@Value", lValue}})
+        Dim lDateID As Long = Exec("INSERT INTO [PricingEffectiveDate] ([PricingHeaderID], [EffectiveDate]) VALUES (@Header, '2020-01-01')", New Hashtable From {{"@Header", lHeaderID}})
+        Exec("INSERT INTO [PricingQuantityBreak] ([PricingEffectiveDateID], [QtyFrom], [QtyTo], [ValuePerUnit]) VALUES (@Date, 0, 2147483647, @Rate)", New Hashtable From {{"@Date", lDateID}, {"@Rate", decRate}})
+    End Sub
+
+    ''' <summary>
+    ''' What a user enters before booking: two depots with their areas, the GST tax as the default,
+    ''' a customer and a carrier (costed at piece rate plus freight), and their price cards: 0.50 a
+    ''' kilogram for the customer, 5.00 an item for the carrier. Gives the carrier's subcontractor ID.
+    ''' </summary>
+    Private Shared Function SetUpCustomerAndCarrier() As Long
+        For Each sDepot As String In {"SYD", "MEL"}
+            Dim lDepotID As Long = Exec("INSERT INTO [TMS_Depot] ([Code], [Name]) VALUES (@Code, @Code)", New Hashtable From {{"@Code", sDepot}})
+            Exec("INSERT INTO [PickupDeliveryArea] ([Code], [Description], [DepotID]) VALUES (@Code, @Code, @DepotID)", New Hashtable From {{"@Code", sDepot}, {"@DepotID", lDepotID}})
+        Next
+        Dim lTaxID As Long = Exec("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TAX', 'GST', 'Goods and services tax', 10)")
+        Exec("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [FlagField1]) VALUES ('BAS_DEFAULT_TAX', 'BAS_GST', 'Default tax', @Tax, 1)", New Hashtable From {{"@Tax", lTaxID}})
+        Dim lDebtorID As Long = Exec("INSERT INTO [Debtor] ([DebtorNo], [DebtorName]) VALUES ('CUST1', 'First customer')")
+        Dim lCreditorID As Long = Exec("INSERT INTO [Creditor] ([Code], [Name]) VALUES ('CARRIER1', 'First carrier')")
+        Dim lSubcontractorID As Long = Exec("INSERT INTO [TMS_Subcontractor] ([CreditorID], [WebAddress], [CostCalculationMethodPID]) SELECT @Creditor, '', [ID] FROM [Param] WHERE [Param] = 'SUBCON_COST_CALC_METHOD' AND [NumField1] = @Method",
+                                            New Hashtable From {{"@Creditor", lCreditorID}, {"@Method", CInt(eSubcontractorCostCalculationMethod.PieceRateChargesPlusFreight)}})
+        AddPriceCard("GENERAL", lDebtorID, 0.5D)
+        AddPriceCard("TRANSPORT_DEFAULT", lSubcontractorID, 5D)
+        Return lSubcontractorID
+    End Function
+
+    ''' <summary>A consignment of the first customer from Sydney to Melbourne: 3 cartons of 40 kg and a pallet of 200 kg.</summary>
+    Private Shared Function BookTwoLines() As cls_TMS_Consignment
+        Dim typConsignment As New cls_TMS_Consignment With {.Consignment_Date = Today, .PickupDate = Today, .DeliveryDate = Today.AddDays(1), .DebtorID = 1, .SenderName = "Sender", .ReceiverName = "Receiver",
+                                                            .SenderAddress = New cls_Address With {.Address = "1 George St", .Suburb = "Sydney", .Postcode = "2000"},
+                                                            .ReceiverAddress = New cls_Address With {.Address = "1 Collins St", .Suburb = "Melbourne", .Postcode = "3000"},
+                                                            .SenderAreaID = 1, .ReceiverAreaID = 2, .EnteredByID = gchlHandler.UserID, .DateEntered = Now, .LastUserID = gchlHandler.UserID, .LastUpdated = Now,
+                                                            .ConsignmentLines = {New cls_TMS_ConsignmentLine With {.LineNumber = "1", .Description = "Cartons", .Items = 3, .Weight = 40},
+                                                                                 New cls_TMS_ConsignmentLine With {.LineNumber = "2", .Description = "Pallet", .Items = 1, .Weight = 200}}}
+        clsConsignment.PopulateAreaDepots(typConsignment, gtypConnection, False)
+        Assert.True(clsConsignment.InsertConsignment(typConsignment, gtypConnection))
+        Return clsConsignment.GetConsignment(typConsignment.ID, gtypConnection, False, True)
+    End Function
+
+    <Fact>
+    Public Sub TwoLineConsignment_IsPricedFromThePriceCard_AndCostedForItsCarrier()
+        StartOnNewDatabase("TransportPricingTest")
+        Dim lSubcontractorID As Long = SetUpCustomerAndCarrier()
+        Dim typConsignment As cls_TMS_Consignment = BookTwoLines()
+
+        Assert.True(clsPricingInstance.GetConsignmentPricing(gtypConnection).ConsignmentPricing(typConsignment))
+
+        ' 40 kg and 200 kg at 0.50 a kilogram.
+        Assert.Equal({20D, 100D}, typConsignment.ConsignmentLines.Select(Function(l) l.LineTotal))
+        Assert.Equal(120D, typConsignment.SubTotal)
+        Assert.Equal(YesNoType.Yes, typConsignment.PricedOK)
+
+        clsConsignment.PopulateSubcontractorCalcMethod(typConsignment, lSubcontractorID, gtypConnection)
+        Dim typCosting As New clsTransportMainCosting(gtypConnection) With {.Consignment = typConsignment}
+        Assert.True(typCosting.Calculate())
+        ' Four items at 5.00 each, saved as the consignment's subcontractor cost.
+        Assert.Equal(20D, typCosting.CarrierCost)
+        Assert.Equal(20D, clsConsignmentCost.GetTMS_ConsignmentCost(typConsignment.ID, False, gtypConnection).SubContractorCost)
+        Dim sMessages As String = gchlHandler.GetMessageHistory()
+        Assert.True(sMessages = "", sMessages)
+    End Sub
+
+    <Fact>
+    Public Sub ProofOfPickup_IsRecorded_AndOneWithoutItsReasonNoteIsRefused()
+        StartOnNewDatabase("TransportPOPTest")
+        SetUpCustomerAndCarrier()
+        Dim typConsignment As cls_TMS_Consignment = BookTwoLines()
+
+        Assert.True(clsTMSPOP.InsertTMS_POP(New cls_TMSPOP With {.ConsignmentID = typConsignment.ID, .ReasonNote = "Picked up at the dock", .DateTime = Now, .DateArrived = Now}, gtypConnection))
+        Assert.Equal("Picked up at the dock", gtypConnection.dbcConnector.GetDataSet("SELECT [ReasonNote] FROM [TMS_POP] WHERE [ConsignmentID] = " & typConsignment.ID).Tables(0).Rows(0)(0))
+
+        ' The class's own check refuses an empty reason note: nothing is written and the save fails.
+        Assert.False(clsTMSPOP.InsertTMS_POP(New cls_TMSPOP With {.ConsignmentID = typConsignment.ID, .DateTime = Now}, gtypConnection))
+        Assert.Contains("[ReasonNote] cannot be empty.", gchlHandler.GetMessageHistory())
+        Assert.Equal(1, gtypConnection.dbcConnector.GetDataSet("SELECT * FROM [TMS_POP]").Tables(0).Rows.Count)
+    End Sub
 End Class
