@@ -84,11 +84,6 @@ Public Class TransportQueueTests
                                                     New Hashtable From {{"@Name", sPreference}, {"@Yes", clsYesNoVar.Yes(Connection)}}))
     End Sub
 
-    Private Shared Function ServerLog() As String
-        Dim dtsLog As DataSet = LogSystem.clsGlobal.gdbcConnector.GetDataSet("SELECT [Source], [Description] FROM [SystemLog] ORDER BY [ID] DESC")
-        Return String.Join(vbLf, dtsLog.Tables(0).Rows.Cast(Of DataRow).Take(15).Select(Function(r) r(0).ToString & ": " & r(1).ToString))
-    End Function
-
     Private Class ServiceUnderTest
         Inherits clsService
         Friend Sub StartAsServiceManagerDoes()
@@ -146,5 +141,40 @@ Public Class TransportQueueTests
 
         Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount("SELECT * FROM [ServerQueue]") = 0))
         Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount("SELECT * FROM [TMS_Consignment] WHERE [ID] = " & typConsignment.ID & " AND [SubTotal] = 30") = 1))
+    End Sub
+
+    <Fact>
+    Public Sub SimplePickupsQueue_MarksAPickedUpConsignmentsLinesPickedUp()
+        Dim typManifest As cls_TMS_Manifest = Nothing
+        Dim typConsignment As cls_TMS_Consignment = BookOntoManifest(e_ManifestType.Pickup, typManifest)
+        ' The pickup run is under way: its lines are active (as putting the manifest in transit sets them).
+        Assert.True(clsTMS_Manifest.SetManifestLinesTrackingStatusTo(typManifest.ID, e_TrackingStatus.Active, e_TrackingStatus.Ready, e_ManifestType.Pickup, Connection))
+        Assert.True(Connection.dbcConnector.ExecSQL("INSERT INTO [PDA_Pickups] ([ConsignmentID], [ManifestID], [Pickedup]) VALUES (@ID, @Manifest, 1)", New Hashtable From {{"@ID", typConsignment.ID}, {"@Manifest", typManifest.ID}}))
+        TurnOn("PROCESS_SIMPLE_PICKUPS")
+
+        Assert.True(New clsServer().ProcessTalleRelTasks())
+
+        Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount("SELECT * FROM [PDA_Pickups]") = 0))
+        Dim lPickedUpID As Long = clsParamVar.GetID(Connection, "TRACKING_STATUS", e_TrackingStatus.PickedUp)
+        Assert.Equal(2, ServerTests.RowCount("SELECT * FROM [TMS_ManifestLine] WHERE [ManifestID] = " & typManifest.ID & " AND [LineStatusID] = " & lPickedUpID))
+    End Sub
+
+    <Fact>
+    Public Sub RejectPickupsQueue_TakesARejectedPickupOffItsManifest()
+        Dim typManifest As cls_TMS_Manifest = Nothing
+        Dim typConsignment As cls_TMS_Consignment = BookOntoManifest(e_ManifestType.Pickup, typManifest)
+        ' The handheld left a proof of pickup whose items the driver rejected, with a reject reason.
+        Assert.True(clsTMS_Manifest.SetManifestLinesTrackingStatusTo(typManifest.ID, e_TrackingStatus.Pickup, e_TrackingStatus.Ready, e_ManifestType.Pickup, Connection))
+        Assert.True(Connection.dbcConnector.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description]) VALUES ('PDA_REJECT_PICKUP_REASON', 'REFUSED', 'Refused by the driver')"))
+        Dim lReasonID As Long = Connection.dbcConnector.Identity
+        Dim typPOP As New cls_TMSPOP With {.ConsignmentID = typConsignment.ID, .ManifestID = typManifest.ID, .ReasonNote = "Not ready", .DateTime = Now}
+        Assert.True(clsTMSPOP.InsertTMS_POP(typPOP, Connection))
+        Assert.True(Connection.dbcConnector.ExecSQL("INSERT INTO [TMS_POP_CNItemLine] ([ManifestLineID], [CNItemLineID], [POPID], [ReasonID]) SELECT [ID], [CNItemLineID], @POP, @Reason FROM [TMS_ManifestLine] WHERE [ManifestID] = @Manifest",
+                                                    New Hashtable From {{"@POP", Connection.dbcConnector.GetDataSet("SELECT MAX([ID]) FROM [TMS_POP]").Tables(0).Rows(0)(0)}, {"@Reason", lReasonID}, {"@Manifest", typManifest.ID}}))
+        TurnOn("PROCESS_REJECT_PICKUPS")
+
+        Assert.True(New clsServer().ProcessTalleRelTasks())
+
+        Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount("SELECT * FROM [TMS_ManifestLine] WHERE [ManifestID] = " & typManifest.ID) = 0))
     End Sub
 End Class
