@@ -401,7 +401,7 @@ Partial Public Class clsTMSPOD
 
             Select Case typConnection.dbcConnector.DatasetIsEmpty(ds)
                 Case TrueFalseErrorType.Error
-
+                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 Case TrueFalseErrorType.False
                     PopulateConsignmentVariables(typConnection)
 
