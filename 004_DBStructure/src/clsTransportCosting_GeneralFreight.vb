@@ -610,7 +610,7 @@ Public Class clsTransportCosting_GeneralFreight
                                      "           SELECT DISTINCT TMS_TransportPackageLine.ConsignmentID, ManifestLine.ManifestID " + vbNewLine +
                                      vbTab & vbTab & vbTab & "FROM TMS_ManifestLine AS ManifestLine" + vbNewLine +
                                      "           INNER JOIN TMS_TransportPackageLine ON TMS_TransportPackageLine.TransportPAckageID = ManifestLine.TransportPackageID " +
-                                     "           WHERE ManifestID = " & lManifestID &
+                                     "           WHERE ManifestLine.ManifestID = " & lManifestID &
                                      "           AND ManifestLine.TransportPackageID > 0) AS ManifestLine ON ManifestLine.ManifestID = MAN.ID " + vbNewLine +
                                      "LEFT JOIN TMS_Consignment C ON C.ID = ManifestLine.ConsignmentID " + vbNewLine +
                                      "LEFT JOIN Address SA ON SA.ID = C.SenderAddressID " + vbNewLine +

@@ -172,6 +172,30 @@ Public Class TransportJobTests
     End Sub
 
     <Fact>
+    Public Sub Manifest_IsCostedForItsCarrier()
+        StartOnNewDatabase("TransportManifestCostTest")
+        Dim lSubcontractorID As Long = SetUpCustomerAndCarrier()
+        Dim typConsignment As cls_TMS_Consignment = BookTwoLines()
+        Dim typTracking As New clsTrackingParams(gtypConnection)
+        Exec("INSERT INTO [TMS_ConsignmentPlanning] ([ConsignmentID], [CNItemLineID], [LocationReferenceTypeID], [LocationReferenceID], [StatusID], [InActualFlag], [LastMovementDate]) VALUES (@ID, 0, @DepotType, 1, @AtDepot, 1, @Date)",
+             New Hashtable From {{"@ID", typConsignment.ID}, {"@DepotType", typTracking.DepotLocationID}, {"@Date", Now}, {"@AtDepot", clsParamVar.GetID(gtypConnection, "TRACKING_STATUS", e_TrackingStatus.eAtDepot)}})
+        Assert.True(clsConsignmentPlanning.SplitConsignment(typConsignment.ID, False, gtypConnection))
+        Dim typManifest As New cls_TMS_Manifest With {.FromDepotID = 1, ._FromDepotCode = "SYD", .ToDepotID = 2, .DateEntered = Today, .EstStartDateTime = Today, .EstFinishDateTime = Today.AddDays(1), .SubcontractorID = lSubcontractorID,
+                                                      .StatusID = clsParamVar.GetID(gtypConnection, "MANIFEST_STATUS", e_ManifestStatus.NEW_MANIFEST)}
+        Assert.True(clsTMS_Manifest.InsertTMS_Manifest(typManifest, gtypConnection))
+        Dim lstPlanningIDs As List(Of Long) = gtypConnection.dbcConnector.GetDataSet("SELECT [ID] FROM [TMS_ConsignmentPlanning] WHERE [ConsignmentID] = @ID AND [InActualFlag] = 1 AND [CNItemLineID] > 0", "Table",
+                                                                                     New Hashtable From {{"@ID", typConsignment.ID}}).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) CLng(r("ID"))).ToList
+        Assert.True(clsTMS_Manifest.SetConsignmentToManifest(1, lstPlanningIDs, typManifest.ID, 0, e_ManifestType.Line_Haul, typTracking, gtypConnection))
+
+        Dim typCosting As New clsTransportMainCosting(gtypConnection) With {.Manifest = clsTMS_Manifest.GetTMS_Manifest(typManifest.ID, gtypConnection)}
+        Dim bCosted As Boolean = typCosting.Calculate()
+        Dim sMessages As String = gchlHandler.GetMessageHistory()
+        Assert.True(bCosted, sMessages)
+        Assert.Equal(20D, typCosting.CarrierCost)
+        Assert.True(sMessages = "", sMessages)
+    End Sub
+
+    <Fact>
     Public Sub ProofOfPickup_IsRecorded_AndOneWithoutItsReasonNoteIsRefused()
         StartOnNewDatabase("TransportPOPTest")
         SetUpCustomerAndCarrier()
