@@ -6120,6 +6120,10 @@ INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('SUBCO
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('SUBCON_COST_CALC_METHOD', 'STANDARD', 'Standard', 3)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('SUBCON_COST_CALC_METHOD', 'COMMISSION', 'Freight charge by commission rate', 4)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('SUBCON_COST_CALC_METHOD', 'PIECE_FREIGHT', 'Piece rate charges plus freight', 5)
+-- The folders the server's photo queues save handheld photos to (DirectoryConfig.DirectoryTypeID;
+-- eDirectoryType in NumField1); the folder itself is set up on the server's machine.
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DIRECTORY_TYPE', 'CONSIGNMENT_PHOTO', 'Consignment photos', 15)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DIRECTORY_TYPE', 'EVENTSCANNING_PHOTO', 'Event scanning photos', 19)
 GO
 
 -- Warehouse: stock, bins, orders
