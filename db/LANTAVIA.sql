@@ -4559,15 +4559,6 @@ CREATE TABLE [TMS_ConsignmentBCTI] (
 )
 GO
 
-CREATE TABLE [TMS_ConsignmentBookingReference] (
-    [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
-    [ConsignmentID] bigint NOT NULL DEFAULT 0,
-    [BookingReference] nvarchar(255) NOT NULL DEFAULT '',
-    [LastUpdated] datetime NULL,
-    [LastUserID] bigint NOT NULL DEFAULT 0
-)
-GO
-
 CREATE TABLE [TMS_ConsignmentBookingReferences] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [ConsignmentID] bigint NOT NULL DEFAULT 0,

@@ -238,7 +238,7 @@ Public Class clsTMS_ConsignmentBookingReference
             strReturn &= ", [BookingReference] "
             strReturn &= ", [LastUpdated] "
             strReturn &= ", [LastUserID] "
-            strReturn &= " FROM [TMS_ConsignmentBookingReference] "
+            strReturn &= " FROM [TMS_ConsignmentBookingReferences] "
             ' The condition is appended verbatim after the table name, so it must start with a
             ' space and its own keyword, for example " WHERE [ID] = 42".
             strReturn &= sCondition

@@ -169,7 +169,7 @@ Partial Public Class clsTMS_Manifest
             Dim dstDataset As DataSet
             Dim sSQL As String
 
-            sSQL = "SELECT ID FROM TMS_Manifest WHERE ManifestNo = " & typConnection.dbcConnector.Str2SQL(sManifestNo)
+            sSQL = "SELECT ID FROM TMS_Manifest WHERE ManifestNumber = " & typConnection.dbcConnector.Str2SQL(sManifestNo)
 
             dstDataset = typConnection.dbcConnector.GetDataSet(sSQL)
 

@@ -71,6 +71,7 @@ Public Class TransportJobTests
         Assert.Equal({"CN00000001001", "CN00000001002", "CN00000001003"}, lstItems.Select(Function(i) i.Barcode))
         Assert.Equal({13.333333, 13.333333, 13.333334}, lstItems.Select(Function(i) Math.Round(i.Weight, 6)))
         Assert.Equal("S000001", clsTMS_Manifest.GetTMS_Manifest(typManifest.ID, gtypConnection).ManifestNumber)
+        Assert.True(clsTMS_Manifest.GetTMS_ManifestExists("S000001", gtypConnection))
         Dim dtbLines As DataTable = gtypConnection.dbcConnector.GetDataSet("SELECT L.[OrderPosition], L.[LineStatusID], L.[CNItemLineID], P.[StatusID], P.[OutProposedFlag] FROM [TMS_ManifestLine] AS L " &
                                                                            "INNER JOIN [TMS_ConsignmentPlanning] AS P ON P.[ID] = L.[PrevPlanningID] WHERE L.[ManifestID] = @ID ORDER BY L.[OrderPosition]", "Table",
                                                                            New Hashtable From {{"@ID", typManifest.ID}}).Tables(0)
@@ -193,6 +194,18 @@ Public Class TransportJobTests
         Assert.True(bCosted, sMessages)
         Assert.Equal(20D, typCosting.CarrierCost)
         Assert.True(sMessages = "", sMessages)
+    End Sub
+
+    <Fact>
+    Public Sub BookingReference_IsFoundOnceSaved()
+        StartOnNewDatabase("TransportBookingTest")
+        SetUpCustomerAndCarrier()
+        Dim typConsignment As cls_TMS_Consignment = BookTwoLines()
+
+        Assert.True(clsTMS_ConsignmentBookingReference.InsertTMS_ConsignmentBookingReference(New cls_TMS_ConsignmentBookingReference With {.ConsignmentID = typConsignment.ID, .BookingReference = "BK-1001", .LastUpdated = Now}, CType(gtypConnection, clsConnectionVars)))
+
+        Assert.True(clsTMS_ConsignmentBookingReference.IsExist_TMS_ConsignmentBookingReference("BK-1001", CType(gtypConnection, clsConnectionVars)))
+        Assert.False(clsTMS_ConsignmentBookingReference.IsExist_TMS_ConsignmentBookingReference("BK-1002", CType(gtypConnection, clsConnectionVars)))
     End Sub
 
     <Fact>
