@@ -5,8 +5,9 @@ Imports LANTAVIA.Enums
 ''' <summary>
 ''' The SQL forms 004's business classes send that SQL Server accepts, and the database's own
 ''' procedures and functions, run on the stand-in through the client's connection: a number
-''' written before a keyword, an UPDATE of a joined alias, table functions in FROM and CROSS APPLY,
-''' procedures on EXEC, and a second connection while a transaction is open.
+''' written before a keyword, an UPDATE of a joined alias (in a batch with a table variable and a
+''' cursor), table functions in FROM and CROSS APPLY, procedures on EXEC, and a second connection
+''' while a transaction is open.
 ''' </summary>
 Public Class StandInFormsTests
 
