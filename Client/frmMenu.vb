@@ -122,6 +122,8 @@ Friend Class frmMenu
                 frmScreen = New BrataTec.frmFunctionListing
             Case "mnufunction_edit", "mnuwebfunction_edit"
                 frmScreen = New BrataTec.frmFunction With {.WebMode = sMenuName.StartsWith("mnuweb")}
+            Case "mnufunctionitem_entry"
+                frmScreen = New BrataTec.frmFunctionItem
             Case "mnufunctionusers"
                 frmScreen = New BrataTec.frmFunctionUsers
             Case "mnuuserpermissions"
@@ -146,14 +148,20 @@ Friend Class frmMenu
                 frmScreen = New DBStructure.frmPricingMethodPriority(gtypConnection)
             Case "mnurounding"
                 frmScreen = New DBStructure.frmRounding(gtypConnection)
+            Case "mnucustomerrateprinting"
+                frmScreen = New DBStructure.frmCustomerRatePrinting(gtypConnection)
             Case "mnuclientpreferences"
                 frmScreen = New DBStructure.frmClientPreferences(gtypConnection)
             Case "mnuclientpreferencesuser_edit"
                 frmScreen = New DBStructure.frmClientPreferencesUser(gtypConnection)
             Case "mnuclientprefvalues_listing", "mnuclientprefvalues_listbox"
                 frmScreen = New DBStructure.frmClientPrefValuesListing(gtypConnection)
+            Case "mnugetvalue"
+                frmScreen = New DBStructure.frmGetValue With {.ConnectionObject = gtypConnection}
             Case "mnunumberselection"
                 frmScreen = New DBStructure.frmNumberSelection(gtypConnection)
+            Case "mnuquestionbox"
+                frmScreen = New DBStructure.frmQuestionBox With {.ConnectionObject = gtypConnection}
             Case "mnutextselection"
                 frmScreen = New DBStructure.frmTextSelection(gtypConnection)
             Case "mnulogviewer"

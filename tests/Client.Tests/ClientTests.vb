@@ -205,12 +205,14 @@ Public Class ClientTests
 
     <Fact>
     Public Sub CustomerRatePrinting_AsksForTheCustomer_AndItsReportHoldsTheCustomersPrices()
-        ' A customer-and-product pricing code (its tables' type enums: debtor 1, product 11) pricing both products for CUST02.
+        ' A customer-and-product pricing header (its tables' type enums: debtor 1, product 11, each made when the seed lacks it) pricing both products for CUST02.
+        Dim sTable As String = "(SELECT MIN(T.[ID]) FROM [Param] AS T INNER JOIN [Param] AS E ON E.[ID] = T.[NumField1] WHERE T.[Param] = 'PRICING_TABLE' AND E.[NumField1] = {0})"
         For Each sSQL As String In {"INSERT INTO [Debtor] ([DebtorNo], [DebtorName]) VALUES ('CUST01', 'Harbour Foods'), ('CUST02', 'Northside Traders')",
                                     "INSERT INTO [Product] ([Code], [LongDescription]) VALUES ('PRD01', 'Olive oil 1L'), ('PRD02', 'Rice 5kg')",
-                                    "INSERT INTO [Param] ([Param], [Code], [NumField1]) VALUES ('PRICING_TABLE_TYPE_ENUM', 'DEBTOR', 1), ('PRICING_TABLE_TYPE_ENUM', 'PRODUCT', 11)",
-                                    "INSERT INTO [Param] ([Param], [Code], [NumField1]) SELECT 'PRICING_TABLE', [Code], [ID] FROM [Param] WHERE [Param] = 'PRICING_TABLE_TYPE_ENUM'",
-                                    "INSERT INTO [PricingHeader] ([PricingTableTypeID_1], [PricingTableID_1], [PricingTableTypeID_2], [PricingTableID_2]) SELECT D.[ID], 2, P.[ID], [Product].[ID] FROM [Param] AS D, [Param] AS P, [Product] WHERE D.[Param] = 'PRICING_TABLE' AND D.[Code] = 'DEBTOR' AND P.[Param] = 'PRICING_TABLE' AND P.[Code] = 'PRODUCT'",
+                                    "INSERT INTO [Param] ([Param], [Code], [NumField1]) SELECT 'PRICING_TABLE_TYPE_ENUM', '1', 1 WHERE NOT EXISTS (SELECT 1 FROM [Param] WHERE [Param] = 'PRICING_TABLE_TYPE_ENUM' AND [NumField1] = 1)",
+                                    "INSERT INTO [Param] ([Param], [Code], [NumField1]) SELECT 'PRICING_TABLE_TYPE_ENUM', '11', 11 WHERE NOT EXISTS (SELECT 1 FROM [Param] WHERE [Param] = 'PRICING_TABLE_TYPE_ENUM' AND [NumField1] = 11)",
+                                    "INSERT INTO [Param] ([Param], [Code], [NumField1]) SELECT 'PRICING_TABLE', E.[Code], E.[ID] FROM [Param] AS E WHERE E.[Param] = 'PRICING_TABLE_TYPE_ENUM' AND E.[NumField1] IN (1, 11) AND NOT EXISTS (SELECT 1 FROM [Param] AS T WHERE T.[Param] = 'PRICING_TABLE' AND T.[NumField1] = E.[ID])",
+                                    "INSERT INTO [PricingHeader] ([PricingTableTypeID_1], [PricingTableID_1], [PricingTableTypeID_2], [PricingTableID_2]) SELECT " & String.Format(sTable, 1) & ", 2, " & String.Format(sTable, 11) & ", [ID] FROM [Product]",
                                     "INSERT INTO [PricingEffectiveDate] ([PricingHeaderID], [EffectiveDate], [FixedValue]) SELECT [ID], '20260101', 10 + [ID] FROM [PricingHeader]"}
             Assert.True(gtypConnection.dbcConnector.ExecSQL(sSQL), sSQL)
         Next

@@ -57,9 +57,9 @@ Public Class ListLookupTests
         ' pricing code, silently); an invoiced one is refused there, and the refusal is logged.
         Dim typPricing As New StockOrder(gtypConnection)
         Assert.False(typPricing.Calculate(New cls_StockOrder With {.FinancialStatusID = clsParamVar.GetID(gtypConnection, "STOCK_ORDER_FIN_STATUS", eStockOrderFinStatus.Entered)}))
-        Assert.DoesNotContain("clsWarehousePricing_StockOrder_1", gchlHandler.GetMessageHistory())
+        Assert.DoesNotContain("The stock order is already invoiced", gchlHandler.GetMessageHistory())
         Assert.False(typPricing.Calculate(New cls_StockOrder With {.FinancialStatusID = clsParamVar.GetID(gtypConnection, "STOCK_ORDER_FIN_STATUS", eStockOrderFinStatus.Invoiced)}))
-        Assert.Contains("clsWarehousePricing_StockOrder_1", gchlHandler.GetMessageHistory())
+        Assert.Contains("The stock order is already invoiced", gchlHandler.GetMessageHistory())
     End Sub
 
 End Class
