@@ -3738,6 +3738,9 @@ INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsMinSalesOrder_4_Con
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsMinSalesOrder_5_Cont', 'The order is below the minimum of %V1% units, %V2% value or %V3% weight. Continue?')
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsMinSalesOrder_6_Cont', 'The order should be in multiples of %V1%. Continue?')
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsPurchaseOrderCostUpdate_1', 'Cost update %V1% can no longer be cancelled.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmSupport_7', 'You have no e-mail address. Send from %V1%?')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmSupport_8', 'There is no receiver. Send to %V1%?')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsMasterBatch_StockIssued', 'Stock has already been issued to these batches: %V1% Continue?')
 GO
 
 -- ---------------------------------------------------------------- Business-layer jobs 24 to 28 (004_DBStructure)
