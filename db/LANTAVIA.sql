@@ -9140,6 +9140,85 @@ CREATE TABLE [WMS_ServiceCreditLine] (
 GO
 
 
+-- Finance seed: the number series of invoices, credit notes, creditor invoices, journals, cash
+-- receipts, bulk creditor payments and bank reconciliations (clsCommonFunctions.GenerateNumber:
+-- NumField1 the length, NumField2 the first number, TextField1/TextField2 the table and column,
+-- TextField3 the prefix).
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3], [TextField4]) VALUES ('AUTO_NUMBER', 'INVOICE', 'Invoice number', 8, 1, 'FMS_InvoiceHeader', 'InvoiceNo', '', '')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3], [TextField4]) VALUES ('AUTO_NUMBER', 'CREDIT_NOTES', 'Credit note number', 8, 1, 'FMS_InvoiceHeader', 'InvoiceNo', 'CN', '')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3], [TextField4]) VALUES ('AUTO_NUMBER', 'INVOICE_RUN', 'Invoice run number', 6, 1, 'FMS_InvoiceRun', 'RunNo', 'IR', '')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3], [TextField4]) VALUES ('AUTO_NUMBER', 'CREDITOR_INVOICE', 'Creditor invoice number', 8, 1, 'FMS_CreditorInvoice', 'InvoiceNo', 'CI', '')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3], [TextField4]) VALUES ('AUTO_NUMBER', 'CREDITOR_ADJUSTMENT', 'Creditor adjustment note number', 8, 1, 'FMS_CreditorInvoice', 'InvoiceNo', 'CA', '')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3], [TextField4]) VALUES ('AUTO_NUMBER', 'DEBTOR_JOURNAL', 'Debtor journal number', 8, 1, 'FMS_DebtorJournal', 'JournalNo', 'DJ', '')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3], [TextField4]) VALUES ('AUTO_NUMBER', 'CREDITOR_JOURNAL', 'Creditor journal number', 8, 1, 'FMS_CreditorJournal', 'JournalNo', 'CJ', '')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3], [TextField4]) VALUES ('AUTO_NUMBER', 'CASH_RECEIPT', 'Cash receipt number', 8, 1, 'FMS_CashReceiptsHeader', 'ReceiptNo', 'CR', '')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3], [TextField4]) VALUES ('AUTO_NUMBER', 'PRE_CASH_RECEIPT', 'Pre-cash receipt folio number', 8, 1, 'FMS_CashReceiptsHeader', 'FolioNo', 'PCR', '')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3], [TextField4]) VALUES ('AUTO_NUMBER', 'BANK_DEPOSIT', 'Bank deposit number', 8, 1, 'FMS_BankDeposit', 'DepositNo', 'BD', '')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3], [TextField4]) VALUES ('AUTO_NUMBER', 'CREDITOR_PAYMENT_BULK', 'Bulk creditor payment number', 8, 1, 'FMS_CreditorPayment_Bulk', 'PaymentNo', 'CP', '')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3], [TextField4]) VALUES ('AUTO_NUMBER', 'PRE_CREDITOR_PAYMENT_BULK', 'Pre-payment folio number of bulk creditor payments', 8, 1, 'FMS_CreditorPayment_Bulk', 'FolioNo', 'PCP', '')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3], [TextField4]) VALUES ('AUTO_NUMBER', 'BANK_RECONCILIATION', 'Bank reconciliation number', 8, 1, 'FMS_BankReconciliation', 'ReconciliationNo', 'BR', '')
+GO
+
+-- The lists the finance classes read, each with its enum value as Code and NumField1: invoice run
+-- types (eInvoiceRunType).
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INVOICE_RUN_TYPE', '1', 'Consignment', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INVOICE_RUN_TYPE', '2', 'Manual Invoice', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INVOICE_RUN_TYPE', '3', 'Manual Credit Notes', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INVOICE_RUN_TYPE', '4', 'All Invoices', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INVOICE_RUN_TYPE', '5', 'WMS Invoice', 5)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INVOICE_RUN_TYPE', '6', 'IMS Invoice', 6)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INVOICE_RUN_TYPE', '7', 'Sales Order', 7)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INVOICE_RUN_TYPE', '8', 'Manual Quote', 8)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INVOICE_RUN_TYPE', '9', 'Manual Service Invoice', 9)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INVOICE_RUN_TYPE', '10', 'Purchase Credit', 10)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INVOICE_RUN_TYPE', '11', 'Manual Service Credit Note', 11)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INVOICE_RUN_TYPE', '12', 'Manual Template', 12)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INVOICE_RUN_TYPE', '13', 'Interim TMS Pre-Invoice', 13)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INVOICE_RUN_TYPE', '14', 'WMS Deliveries', 14)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INVOICE_RUN_TYPE', '15', 'EPOD', 15)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INVOICE_RUN_TYPE', '16', 'Meridian', 16)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INVOICE_RUN_TYPE', '17', 'Standard Invoice', 17)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INVOICE_RUN_TYPE', '18', 'Sales Order Confirmation', 18)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INVOICE_RUN_TYPE', '19', 'Box Client WMS', 19)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INVOICE_RUN_TYPE', '20', 'Accrual', 20)
+-- The BAS (tax report) categories, the labels of eBASCategories as Code (NumField1 1 where the
+-- amounts carry GST, as journal posting reads it), and the BAS document types by the values the
+-- creditor invoice posting (2, 4), bank reconciliation (5), prompt payment (6) and journal
+-- posting (0) look them up by in NumField1.
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'G01', 'Total sales', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'G02', 'Export sales', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'G03', 'Other GST-free sales', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'G04', 'Input taxed sales', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'G07', 'Adjustments', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'G10', 'Capital purchases', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'G11', 'Non-capital purchases', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'G13', 'Purchases for making input taxed sales', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'G14', 'Purchases without GST in the price', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'G15', 'Estimated purchases for private use or not income tax deductible', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'G18', 'Adjustments', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'W01', 'Total salary, wages and other payments', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'W02', 'Amount withheld from payments shown at W1', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'W03', 'Amount withheld from investment distributions where no TFN is quoted', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'W04', 'Amount withheld from payments where no ABN is quoted', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', '01C', 'Wine equalisation tax payable', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', '01D', 'Wine equalisation tax refundable', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', '01E', 'Luxury car tax payable', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', '01F', 'Luxury car tax refundable', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', '01G', 'Credit from PAYG income tax instalment variation', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', '05A', 'PAYG income tax instalment', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', '05B', 'Credit from PAYG income tax instalment variation', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', '06A', 'FBT instalment', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', '06B', 'Credit from FBT instalment variation', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', '007', 'Deferred company or fund instalment', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', '07C', 'Fuel tax credit over claim', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', '07D', 'Fuel tax credit', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_DOCUMENT_TYPE', '0', 'Manual BAS Entry', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_DOCUMENT_TYPE', '2', 'Creditor Invoice', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_DOCUMENT_TYPE', '4', 'Creditor Adjustment Note', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_DOCUMENT_TYPE', '5', 'Bank Reconciliation Extra Item', 5)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_DOCUMENT_TYPE', '6', 'Prompt Payment', 6)
+GO
+
 -- Manufacturing: BOM, jobs, batch cards
 
 CREATE TABLE [MFG_BOM] (

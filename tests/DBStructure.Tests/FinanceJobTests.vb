@@ -67,15 +67,14 @@ Public Class FinanceJobTests
     Public Sub InvoiceUpdate_PostsInvoicesAndCreditNotesToTheDebtor_AndLeavesOneInAClosedPeriod()
         StartWithNewDatabase("FinanceInvoiceTest")
 
-        ' Set up first: 30-day trading terms, a debtor on them, the BAS category of total sales, a BAS
-        ' quarter, and November closed for debtors invoicing. Then the invoices entered: INV1 and
-        ' credit note CN1 in December, INV2 in November.
+        ' Set up first: 30-day trading terms, a debtor on them, a BAS quarter, and November closed
+        ' for debtors invoicing. Then the invoices entered: INV1 and credit note CN1 in December,
+        ' INV2 in November.
         Dim lTermsID, lG01ID As Long
         With gtypConnection.dbcConnector
             Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRADING_TERMS', '30D', '30 days', 30)"))
             lTermsID = .Identity
-            Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description]) VALUES ('BAS_CATEGORY', 'G01', 'Total sales')"))
-            lG01ID = .Identity
+            lG01ID = DBStructure.clsBASCategory.GetBASCategoryID(eBASCategories.G01, gtypConnection)
             Assert.True(.ExecSQL("INSERT INTO [Debtor] ([DebtorNo], [DebtorName], [TermsID]) VALUES ('C100', 'Coastal Freight', @TermsID)", New Hashtable From {{"@TermsID", lTermsID}}))
             Assert.True(.ExecSQL("INSERT INTO [FMS_BAS_Calendar] ([PeriodStartDate], [PeriodEndDate]) VALUES (@Start, @End)", New Hashtable From {{"@Start", #10/1/2026#}, {"@End", #12/31/2026#}}))
             Assert.True(.ExecSQL("UPDATE [FMS_GL_Calendar] SET [DebtorsInvoicingStatusID] = @Closed WHERE [ID] = 1",
@@ -106,6 +105,99 @@ Public Class FinanceJobTests
             Assert.Equal({"1|2", "1|2", "0|0"}, dtbHeaders.Rows.Cast(Of DataRow).Select(Function(r) r(0) & "|" & r(1)))
         End With
     End Sub
+
+    <Fact>
+    Public Sub SaveInvoice_OfTwoLines_IsPostedToTheDebtorsBalance()
+        StartWithNewDatabase("FinanceSaveInvoiceTest")
+        Dim lDebtorID As Long = AddDebtor("C200", "Harbour Traders")
+
+        Dim typInvoice As New cls_FMS_InvoiceHeader With {
+            .Type_InvCred = DBStructure.clsParamVar.GetID(gtypConnection, "INVOICE_RECORD_TYPE", eInvoiceRecordType.Invoice), .DateField1 = #12/5/2026#,
+            .CustID = lDebtorID, .CustCode = "C200", .CustName = "Harbour Traders", .SubTotal = 300D, .TotalTax = 30D, .TotalAmount = 330D,
+            .InvoiceLines = {New cls_FMS_InvoiceLines With {.LineID = 1, .Qty = 2, .Amount = 100, .TextField1 = "Pallet storage"},
+                             New cls_FMS_InvoiceLines With {.LineID = 2, .Qty = 1, .Amount = 100, .TextField1 = "Handling"}}}
+        Assert.True(DBStructure.clsInvoice.SaveInvoice(typInvoice, gtypConnection), gchlHandler.GetMessageHistory())
+        Assert.Equal(2, DBStructure.clsInvoice.GetInvoiceLines(typInvoice.ID, gtypConnection).Count)
+
+        Dim dtbInvoices As New DataTable
+        dtbInvoices.Columns.Add("ID", GetType(Long))
+        dtbInvoices.Rows.Add(typInvoice.ID)
+        Assert.True(DBStructure.clsInvoiceUpdate.GenerateInvoiceUpdate(dtbInvoices, New ProgressBar, New Label, gtypConnection, False), gchlHandler.GetMessageHistory())
+        Assert.Equal(330D, CDec(gtypConnection.dbcConnector.GetDataSet("SELECT [CurrentBalance] FROM [Debtor] WHERE [ID] = " & lDebtorID).Tables(0).Rows(0)(0)))
+    End Sub
+
+    <Fact>
+    Public Sub InvoiceRun_MakesAnInvoiceOfEachPreInvoice_AndIsFlaggedInvoiced()
+        StartWithNewDatabase("FinanceInvoiceRunTest")
+        Dim lDebtorID As Long = AddDebtor("C300", "Inland Storage")
+
+        Dim typRun As New cls_FMS_InvoiceRun With {.RunTypeID = DBStructure.clsParamVar.GetID(gtypConnection, "INVOICE_RUN_TYPE", eInvoiceRunType.Consignment), .RunDate = #12/20/2026#, .FromDate = #12/1/2026#, .UpToDate = #12/19/2026#}
+        Assert.True(DBStructure.clsInvoiceRun.InsertFMS_InvoiceRun(typRun, gtypConnection, "(" & DBStructure.clsCommonFunctions.GenerateNumber(DBStructure.clsAutoNumber.InvoiceRun, gtypConnection) & ")"), gchlHandler.GetMessageHistory())
+        Dim lRunID As Long = gtypConnection.dbcConnector.Identity
+        ' The run's pre-invoices, as the pre-invoicing of the consignments writes them: two, a line each.
+        Dim lstInfo As New List(Of cls_InvoiceInfo)
+        With gtypConnection.dbcConnector
+            For Each decAmount As Decimal In {55D, 110D}
+                Assert.True(.ExecSQL("INSERT INTO [FMS_PreInvoiceHeader] ([InvoiceRunID], [CustID], [CustCode], [CustName], [Type_InvCred], [SubTotal], [TotalTax], [TotalAmount]) VALUES (@RunID, @DebtorID, 'C300', 'Inland Storage', @TypeID, @Net, @Tax, @Gross)",
+                                     New Hashtable From {{"@RunID", lRunID}, {"@DebtorID", lDebtorID}, {"@TypeID", DBStructure.clsParamVar.GetID(gtypConnection, "INVOICE_RECORD_TYPE", eInvoiceRecordType.Invoice)}, {"@Net", decAmount / 1.1D}, {"@Tax", decAmount / 11D}, {"@Gross", decAmount}}))
+                lstInfo.Add(New cls_InvoiceInfo With {.ID = gtypConnection.dbcConnector.Identity})
+                Assert.True(.ExecSQL("INSERT INTO [FMS_PreInvoiceLines] ([PreInvoiceHeaderID], [LineID], [Qty], [Amount], [Notes]) VALUES (@HeaderID, 1, 1, @Gross, 'Freight')", New Hashtable From {{"@HeaderID", lstInfo.Last.ID}, {"@Gross", decAmount}}))
+            Next
+        End With
+
+        Assert.True(DBStructure.clsInvoice.CreateInvoice(lRunID, #12/20/2026#, lstInfo.ToArray, New ProgressBar, New Label, gtypConnection), gchlHandler.GetMessageHistory())
+        With gtypConnection.dbcConnector
+            Dim dtbInvoices As DataTable = .GetDataSet("SELECT [InvoiceNo], [InvoiceRunID], [TotalAmount] FROM [FMS_InvoiceHeader] ORDER BY [ID]").Tables(0)
+            Assert.Equal({"00000001|" & lRunID & "|55", "00000002|" & lRunID & "|110"}, dtbInvoices.Rows.Cast(Of DataRow).Select(Function(r) r(0) & "|" & r(1) & "|" & CDec(r(2))))
+            Assert.Equal(2, .GetDataSet("SELECT [ID] FROM [FMS_InvoiceLines]").Tables(0).Rows.Count)
+            Assert.Equal(0, .GetDataSet("SELECT [ID] FROM [FMS_PreInvoiceHeader]").Tables(0).Rows.Count)
+        End With
+        Assert.Equal("IR000001|1", DBStructure.clsInvoiceRun.GetFMS_InvoiceRun(lRunID, gtypConnection).RunNo & "|" & CInt(DBStructure.clsInvoiceRun.GetFMS_InvoiceRun(lRunID, gtypConnection).Invoiced))
+    End Sub
+
+    <Fact>
+    Public Sub CreditorInvoice_IsEnteredWithItsNumber_AndPostedToTheCreditor()
+        StartWithNewDatabase("FinanceCreditorInvoiceTest")
+        Dim lCreditorID As Long = AddCreditor("S100", "Fuel Supplies")
+        Dim lG11ID As Long = DBStructure.clsBASCategory.GetBASCategoryID(eBASCategories.G11, gtypConnection)
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [FMS_BAS_Calendar] ([PeriodStartDate], [PeriodEndDate]) VALUES (@Start, @End)", New Hashtable From {{"@Start", #10/1/2026#}, {"@End", #12/31/2026#}}))
+
+        Dim typInvoice As New cls_FMS_CreditorInvoice With {
+            ._AutoInvoiceNo = True, .AdjustNoteFlag = eCreditorInvoiceRecType.Invoice, .CreditorID = lCreditorID, .InvoiceRef = "F-7781", .InvoiceDate = #12/8/2026#,
+            .NettAmount = 200D, .TaxAmount = 20D, .GrossAmount = 220D, .BasCategoryID = lG11ID,
+            .InvoiceDistributions = {New cls_FMS_CreditorInvoiceDist With {.GL_AccountID = 2, .GL_LocationID = 1, .Amount = 200D, .Description = "Diesel"},
+                                     New cls_FMS_CreditorInvoiceDist With {.GL_AccountID = 1, .GL_LocationID = 1, .Amount = 20D, .Description = "GST"}}}
+        Assert.True(DBStructure.clsCreditorInvoice.InsertFMS_CreditorInvoice(typInvoice, gtypConnection), gchlHandler.GetMessageHistory())
+        Assert.Equal("CI00000001", DBStructure.clsCreditorInvoice.GetFMS_CreditorInvoice(typInvoice.ID, gtypConnection).InvoiceNo)
+
+        Dim typVariables As New DBStructure.clsCreditorInvoiceUpdate_Variables(gtypConnection)
+        Assert.True(DBStructure.clsCreditorInvoiceUpdate.ValidateVariables(typVariables, gtypConnection), gchlHandler.GetMessageHistory())
+        Assert.True(New DBStructure.clsCreditorInvoiceUpdate(gtypConnection).UpdateInvoice(typVariables, typInvoice.ID, False, gtypConnection, New ProgressBar, True), gchlHandler.GetMessageHistory())
+        With gtypConnection.dbcConnector
+            Assert.Equal(220D, CDec(.GetDataSet("SELECT [CurrentBalance] FROM [Creditor] WHERE [ID] = " & lCreditorID).Tables(0).Rows(0)(0)))
+            Assert.Equal("1|" & lG11ID & "|200|20", String.Join("|", .GetDataSet("SELECT [BASPeriodID], [BASCategoryID], [NetAmount], [GSTAmount] FROM [FMS_BAS_Detail]").Tables(0).Rows.Cast(Of DataRow).Single().ItemArray.Select(Function(o) CDec(o))))
+        End With
+    End Sub
+
+    ''' <summary>A creditor on 30-day trading terms, as a user enters one.</summary>
+    Private Shared Function AddCreditor(ByVal sCode As String, ByVal sName As String) As Long
+        With gtypConnection.dbcConnector
+            Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRADING_TERMS', '30D', '30 days', 30)"))
+            Dim lTermsID As Long = .Identity
+            Assert.True(.ExecSQL("INSERT INTO [Creditor] ([Code], [Name], [TermsID]) VALUES (@Code, @Name, @TermsID)", New Hashtable From {{"@Code", sCode}, {"@Name", sName}, {"@TermsID", lTermsID}}))
+            Return .Identity
+        End With
+    End Function
+
+    ''' <summary>A debtor on 30-day trading terms, as a user enters one.</summary>
+    Private Shared Function AddDebtor(ByVal sDebtorNo As String, ByVal sName As String) As Long
+        With gtypConnection.dbcConnector
+            Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRADING_TERMS', '30D', '30 days', 30)"))
+            Dim lTermsID As Long = .Identity
+            Assert.True(.ExecSQL("INSERT INTO [Debtor] ([DebtorNo], [DebtorName], [TermsID]) VALUES (@No, @Name, @TermsID)", New Hashtable From {{"@No", sDebtorNo}, {"@Name", sName}, {"@TermsID", lTermsID}}))
+            Return .Identity
+        End With
+    End Function
 
     ''' <summary>
     ''' Starts the client on a new database of its own, with the GL year July 2026 to June 2027 and
