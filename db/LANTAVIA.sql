@@ -9160,7 +9160,11 @@ INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [
 GO
 
 -- The lists the finance classes read, each with its enum value as Code and NumField1: invoice run
--- types (eInvoiceRunType).
+-- types (eInvoiceRunType), journal statuses (eJournalStatus), creditor transaction types
+-- (eCreditorTransactionRecordType), the debtor transaction type of a reversed debtor journal,
+-- bank reconciliation statuses (eBankReconciliationStatus), reconciliation extra statuses and types
+-- (eReconciliationExtraStatus, eReconciliationExtraType), and the record lock type of debtor
+-- journals (eRecordLockType.DebtorJournal).
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INVOICE_RUN_TYPE', '1', 'Consignment', 1)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INVOICE_RUN_TYPE', '2', 'Manual Invoice', 2)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INVOICE_RUN_TYPE', '3', 'Manual Credit Notes', 3)
@@ -9181,6 +9185,35 @@ INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INVOI
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INVOICE_RUN_TYPE', '18', 'Sales Order Confirmation', 18)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INVOICE_RUN_TYPE', '19', 'Box Client WMS', 19)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INVOICE_RUN_TYPE', '20', 'Accrual', 20)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('JOURNAL_STATUS', '0', 'Entered', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('JOURNAL_STATUS', '1', 'Cancelled', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('JOURNAL_STATUS', '2', 'Updated', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('JOURNAL_STATUS', '3', 'Distributed', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CREDITOR_TXN_RECORD_TYPE', '1', 'Invoice', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CREDITOR_TXN_RECORD_TYPE', '2', 'Journal', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CREDITOR_TXN_RECORD_TYPE', '3', 'Payment', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CREDITOR_TXN_RECORD_TYPE', '4', 'Credit', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CREDITOR_TXN_RECORD_TYPE', '5', 'Creditor Journal', 5)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CREDITOR_TXN_RECORD_TYPE', '6', 'Initial Loading', 6)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CREDITOR_TXN_RECORD_TYPE', '7', 'Service Invoice', 7)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CREDITOR_TXN_RECORD_TYPE', '8', 'Withholding Tax', 8)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CREDITOR_TXN_RECORD_TYPE', '9', 'Reverse Invoice', 9)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CREDITOR_TXN_RECORD_TYPE', '10', 'Reverse Credit', 10)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CREDITOR_TXN_RECORD_TYPE', '11', 'Adjustments', 11)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CREDITOR_TXN_RECORD_TYPE', '12', 'Service Adjustment', 12)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CREDITOR_TXN_RECORD_TYPE', '13', 'Reverse Creditor Journal', 13)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DEBTOR_TXN_RECORD_TYPE', '12', 'Reverse Debtor Journal', 12)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BANK_RECONCILIATION_STATUS', '-1', 'Cancelled', -1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BANK_RECONCILIATION_STATUS', '0', 'Entered', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BANK_RECONCILIATION_STATUS', '1', 'Closed', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BANK_RECONCILIATION_STATUS', '2', 'Balanced', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BANK_RECONCILIATION_STATUS', '3', 'Unbalanced', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('RECONCILIATION_EXTRA_STATUS', '1', 'Entered', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('RECONCILIATION_EXTRA_STATUS', '2', 'Distributed', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('RECONCILIATION_EXTRA_STATUS', '3', 'Cancelled', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('RECONCILIATION_EXTRA_TYPE', '1', 'Income', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('RECONCILIATION_EXTRA_TYPE', '2', 'Expense', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('RECORD_LOCK_TYPE', '31', 'Debtor Journal', 31)
 -- The BAS (tax report) categories, the labels of eBASCategories as Code (NumField1 1 where the
 -- amounts carry GST, as journal posting reads it), and the BAS document types by the values the
 -- creditor invoice posting (2, 4), bank reconciliation (5), prompt payment (6) and journal

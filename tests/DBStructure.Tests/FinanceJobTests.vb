@@ -179,6 +179,92 @@ Public Class FinanceJobTests
         End With
     End Sub
 
+    <Fact>
+    Public Sub CashReceipt_IsEnteredWithItsNumberAndLine_AndLowersTheDebtorsBalance()
+        StartWithNewDatabase("FinanceCashReceiptTest")
+        Dim lDebtorID As Long = AddDebtor("C400", "Bayside Imports")
+
+        Dim typReceipt As New cls_FMS_CashReceiptsHeader With {.CustomerID = lDebtorID, .ReceiptDate = #12/14/2026#, .TotalAmount = 110D, .PaymentReference = "EFT 5521",
+            .Details = {New cls_FMS_CashReceiptsLines With {.DocRefTypeID = DBStructure.clsParamVar.GetID(gtypConnection, "DOCUMENT_REF_TYPE", eDocumentReferenceType.UnAllocatedCash), .AmountPaid = 110D}}}
+        Assert.True(DBStructure.clsCommonFunctions.CompleteTransaction(gtypConnection, DBStructure.clsCashReceipt.GetSQL_InsertCashReceipt(typReceipt, True, 2, gtypConnection, False)), gchlHandler.GetMessageHistory())
+
+        typReceipt = DBStructure.clsCashReceipt.GetCashReceiptDetail(1, gtypConnection)
+        Assert.Equal("CR00000001|110|1", typReceipt.ReceiptNo & "|" & typReceipt.TotalAmount & "|" & typReceipt.Details.Length)
+        Assert.Equal(-110D, CDec(gtypConnection.dbcConnector.GetDataSet("SELECT [CurrentBalance] FROM [Debtor] WHERE [ID] = " & lDebtorID).Tables(0).Rows(0)(0)))
+    End Sub
+
+    <Fact>
+    Public Sub DebtorJournal_IsEnteredAndPostedToTheDebtor()
+        StartWithNewDatabase("FinanceDebtorJournalTest")
+        Dim lDebtorID As Long = AddDebtor("C500", "Ridge Logistics")
+
+        Dim typJournal As New cls_FMS_DebtorJournal With {.DebtorID = lDebtorID, .JournalDate = #12/16/2026#, .Amount = -25.5, .Reference = "Damaged carton",
+            .StatusID = DBStructure.clsJournalStatus.JournalStatusID(eJournalStatus.Entered, gtypConnection),
+            .JournalDistributions = {New cls_FMS_DebtorJournalDist With {.GL_AccountID = 2, .GL_LocationID = 1, .Amount = 25.5}}}
+        Assert.True(DBStructure.clsDebtorJournal.InsertFMS_DebtorJournal(typJournal, gtypConnection), gchlHandler.GetMessageHistory())
+        Dim dtbJournals As New DataTable
+        dtbJournals.Columns.Add("ID", GetType(Long))
+        dtbJournals.Rows.Add(typJournal.ID)
+        Assert.True(DBStructure.clsDebtorJournalUpdate.GenerateJournalUpdate(dtbJournals, gtypConnection), gchlHandler.GetMessageHistory())
+
+        typJournal = DBStructure.clsDebtorJournal.GetFMS_DebtorJournal(typJournal.ID, gtypConnection)
+        Assert.Equal("DJ00000001|2|1", typJournal.JournalNo & "|" & typJournal.GLPeriodID & "|" & typJournal.JournalUpdated)
+        With gtypConnection.dbcConnector
+            Assert.Equal(-25.5D, CDec(.GetDataSet("SELECT [CurrentBalance] FROM [Debtor] WHERE [ID] = " & lDebtorID).Tables(0).Rows(0)(0)))
+            Assert.Equal(-25.5D, CDec(.GetDataSet("SELECT [TransactionAmount] FROM [FMS_DebtorTransaction]").Tables(0).Rows.Cast(Of DataRow).Single()(0)))
+        End With
+    End Sub
+
+    <Fact>
+    Public Sub BankReconciliation_IsSavedWithItsLines_AndResavedWithNewOnes()
+        StartWithNewDatabase("FinanceBankRecTest")
+        DBStructure.clsBankRecVariables.Initialised = False
+        DBStructure.clsBankRecVariables.Initialise(gtypConnection)
+        Dim lReceiptTypeID As Long = DBStructure.clsBankRecVariables.BankRecReferenceType_CashReceipt.ID
+
+        Dim typBankRec As New cls_FMS_BankReconciliation With {.StatementNo = "ST-12", .StatementDate = #12/31/2026#, .OpeningDate = #12/1/2026#, .OpeningBalance = 1000, .ClosingBalance = 1165,
+                                                              .BankAccountID = 1, .GLAccountID = 1, .BankDeposits = 165, .StatusID = DBStructure.clsBankRecVariables.BankRecStatusID_Entered}
+        Dim typLines = {New cls_FMS_BankReconciliation_Detail With {.ReferenceTypeID = lReceiptTypeID, .ReferenceID = 1, .StatementDate = #12/31/2026#},
+                        New cls_FMS_BankReconciliation_Detail With {.ReferenceTypeID = lReceiptTypeID, .ReferenceID = 2, .StatementDate = #12/31/2026#}}
+        Assert.True(DBStructure.clsBankReconciliation.SaveBankReconciliation(typBankRec, typLines, gtypConnection), gchlHandler.GetMessageHistory())
+        Assert.NotEqual(0L, DBStructure.clsBankRecVariables.BankRecStatusID_Entered)
+        typBankRec = DBStructure.clsFMS_BankReconciliation.GetFMS_BankReconciliation(typBankRec.ID, gtypConnection)
+        Assert.Equal("BR00000001|ST-12|1165", typBankRec.ReconciliationNo & "|" & typBankRec.StatementNo & "|" & typBankRec.ClosingBalance)
+        Assert.Equal({"1|1", "1|2"}, ReadLines("SELECT [BankReconciliationID], [ReferenceID] FROM [FMS_BankReconciliation_Detail] ORDER BY [ID]"))
+
+        ' Saved again with one line: its lines are replaced, its number stays.
+        typBankRec.ClosingBalance = 1055
+        Assert.True(DBStructure.clsBankReconciliation.SaveBankReconciliation(typBankRec, {typLines(1)}, gtypConnection), gchlHandler.GetMessageHistory())
+        Assert.Equal({"1|2"}, ReadLines("SELECT [BankReconciliationID], [ReferenceID] FROM [FMS_BankReconciliation_Detail] ORDER BY [ID]"))
+        Assert.Equal("BR00000001|1055", ReadLines("SELECT [ReconciliationNo], [ClosingBalance] FROM [FMS_BankReconciliation]").Single())
+    End Sub
+
+    <Fact>
+    Public Sub BudgetImport_OfTwoLines_SetsTheMonthlyBudgetsAndTheYearsBudgets()
+        StartWithNewDatabase("FinanceBudgetImportTest")
+        With gtypConnection.dbcConnector
+            For Each sAccountNo As String In {"6100", "6200"}
+                Assert.True(.ExecSQL("INSERT INTO [FMS_GL_Account] ([GL_AccountNo]) VALUES (@No)", New Hashtable From {{"@No", sAccountNo}}))
+            Next
+            Assert.True(.ExecSQL("INSERT INTO [FMS_GL_Location] ([Code], [Description]) VALUES ('HO', 'Head office')"))
+        End With
+        Dim sFile As String = Path.Combine(Path.GetTempPath(), "Budget FY27.csv")
+        File.WriteAllLines(sFile, {"Location,GL Account,Nov 26,Dec 26", "Head office,6100,1500,1750.5", "Head office,6200,300,320"})
+
+        Using clsBudgetImport As New DBStructure.clsImport(enumImportGenDestinationType.budgetImport, gtypConnection)
+            Assert.True(clsBudgetImport.LoadInputFile(sFile), gchlHandler.GetMessageHistory())
+            Assert.True(clsBudgetImport.ProcessImportedTable(New LANTAVIAGrid.XtraDBGridView), gchlHandler.GetMessageHistory())
+            Assert.True(clsBudgetImport.SaveImportedTable(False), gchlHandler.GetMessageHistory())
+        End Using
+        Assert.Equal({"1|1|1500", "2|1|1750.5", "1|2|300", "2|2|320"}, ReadLines("SELECT [GLPeriodID], [GLAccountID], [BudgetAmount] FROM [FMS_GL_MonthlyMovement] ORDER BY [GLAccountID], [GLPeriodID]"))
+        Assert.Equal({"1|1|1", "1|2|1"}, ReadLines("SELECT [GLYearID], [GLAccountID], [GLLocationID] FROM [FMS_GL_Budget] ORDER BY [GLAccountID]"))
+    End Sub
+
+    ''' <summary>The rows of sSQL, each as its values joined by "|".</summary>
+    Private Shared Function ReadLines(ByVal sSQL As String) As String()
+        Return gtypConnection.dbcConnector.GetDataSet(sSQL).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray.Select(Function(o) If(TypeOf o Is String, o, CStr(CDec(o)))))).ToArray
+    End Function
+
     ''' <summary>A creditor on 30-day trading terms, as a user enters one.</summary>
     Private Shared Function AddCreditor(ByVal sCode As String, ByVal sName As String) As Long
         With gtypConnection.dbcConnector
@@ -218,8 +304,8 @@ Public Class FinanceJobTests
             Assert.True(.ExecSQL("INSERT INTO [FMS_GL_Year] ([Code], [StartDate], [EndDate]) VALUES ('FY27', @Start, @End)",
                                  New Hashtable From {{"@Start", #7/1/2026#}, {"@End", #6/30/2027#}}))
             For Each dtStart As Date In {#11/1/2026#, #12/1/2026#}
-                Assert.True(.ExecSQL("INSERT INTO [FMS_GL_Calendar] ([YearID], [GLPeriod], [PeriodName], [PeriodStartDate], [PeriodEndDate]) VALUES (1, @Period, @Name, @Start, @End)",
-                                     New Hashtable From {{"@Period", CStr(dtStart.Month - 6)}, {"@Name", MonthName(dtStart.Month)}, {"@Start", dtStart}, {"@End", dtStart.AddMonths(1).AddDays(-1)}}))
+                Assert.True(.ExecSQL("INSERT INTO [FMS_GL_Calendar] ([YearID], [GLPeriod], [PeriodName], [PeriodShortName], [PeriodStartDate], [PeriodEndDate]) VALUES (1, @Period, @Name, @ShortName, @Start, @End)",
+                                     New Hashtable From {{"@Period", CStr(dtStart.Month - 6)}, {"@Name", MonthName(dtStart.Month)}, {"@ShortName", dtStart.ToString("MMM yy")}, {"@Start", dtStart}, {"@End", dtStart.AddMonths(1).AddDays(-1)}}))
             Next
         End With
     End Sub
