@@ -8,7 +8,8 @@ Imports LANTAVIA.Interfaces
 ''' One ADO.NET connection, shared by SQLServer and MSAccess. The provider is found through
 ''' DbProviderFactories by the invariant name in the program's appSettings (see
 ''' ProviderSettingKey). Errors are caught and kept: a failing call returns False, Nothing or 0,
-''' and GetErrorException returns the error until ClearErrorException is called.
+''' and GetErrorException returns the error of the last call; in a transaction, of the last
+''' failing call since BeginTransaction, until the next call after its commit or rollback.
 ''' </summary>
 Public MustInherit Class clsDBConnector
     Implements IDatabaseInterface
@@ -157,6 +158,9 @@ Public MustInherit Class clsDBConnector
     ''' parameters, typed eDbType / eSqlDbType (SQL Server) when given.
     ''' </summary>
     Private Function CreateCommand(ByVal sSQL As String, ByVal htParameters As Hashtable, Optional ByVal eDbType As DbType? = Nothing, Optional ByVal eSqlDbType As SqlDbType? = Nothing) As DbCommand
+        ' An error is reported once, for the call that made it: outside a transaction each call
+        ' starts without one.
+        If _trnTransaction Is Nothing Then _exError = Nothing
         If _conConnection Is Nothing OrElse _conConnection.State <> ConnectionState.Open Then
             Throw New InvalidOperationException("The database connection is not open.")
         End If
@@ -255,6 +259,7 @@ Public MustInherit Class clsDBConnector
     Public Function BeginTransaction() As Boolean Implements IDatabaseInterface.BeginTransaction
         SyncLock _objLock
             Try
+                _exError = Nothing
                 If _conConnection Is Nothing Then Throw New InvalidOperationException("The database connection is not open.")
                 _trnTransaction = _conConnection.BeginTransaction()
                 Return True

@@ -260,6 +260,33 @@ Public Class FinanceJobTests
         Assert.Equal({"1|1|1", "1|2|1"}, ReadLines("SELECT [GLYearID], [GLAccountID], [GLLocationID] FROM [FMS_GL_Budget] ORDER BY [GLAccountID]"))
     End Sub
 
+    <Fact>
+    Public Sub AnErrorIsReportedOnce_ForTheCallThatMadeIt_NotByALaterRunRolledBackForItsOwnReason()
+        StartWithNewDatabase("FinanceErrorOnceTest")
+        With gtypConnection.dbcConnector
+            Assert.Null(.GetDataSet("SELECT [ID] FROM [FMS_InvoiceLine]"))
+            Assert.Contains("FMS_InvoiceLine", .GetErrorException.Message)
+            Assert.NotNull(.GetDataSet("SELECT [ID] FROM [FMS_InvoiceLines]"))
+            Assert.Null(.GetErrorException)
+            Assert.Null(.GetDataSet("SELECT [ID] FROM [FMS_InvoiceLine]"))
+        End With
+
+        ' An invoice run whose pre-invoice has no debtor rolls back with no error of its own, so
+        ' the failed query above is not reported for it.
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [FMS_PreInvoiceHeader] ([CustID]) VALUES (0)"))
+        Assert.False(DBStructure.clsInvoice.CreateInvoice(1, #12/20/2026#, {New cls_InvoiceInfo With {.ID = 1}}, New ProgressBar, New Label, gtypConnection))
+        Assert.DoesNotContain("FMS_InvoiceLine", gchlHandler.GetMessageHistory())
+    End Sub
+
+    <Fact>
+    Public Sub CreditorInvoiceUpdate_WithoutTheBASSetUp_TellsTheUserInWords()
+        StartWithNewDatabase("FinanceBASNotSetUpTest")
+        Dim typVariables As New DBStructure.clsCreditorInvoiceUpdate_Variables(gtypConnection)
+        typVariables.lG18_ID = 0
+        Assert.False(DBStructure.clsCreditorInvoiceUpdate.ValidateVariables(typVariables, gtypConnection))
+        Assert.Contains("the BAS document types and the BAS categories G14 and G18 are not set up", gchlHandler.GetMessageHistory())
+    End Sub
+
     ''' <summary>The rows of sSQL, each as its values joined by "|".</summary>
     Private Shared Function ReadLines(ByVal sSQL As String) As String()
         Return gtypConnection.dbcConnector.GetDataSet(sSQL).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray.Select(Function(o) If(TypeOf o Is String, o, CStr(CDec(o)))))).ToArray
