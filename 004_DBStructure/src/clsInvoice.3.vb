@@ -627,7 +627,8 @@ Partial Public Class clsInvoice
     Private Shared Function GetSQL_GetManualInvoiceGLDistributions(ByVal typInvoice As cls_FMS_InvoiceHeader, ByVal typConnection As IConnectionVars) As String
         Dim strSQL As String = " SELECT DST.[ID], DST.[GL_AccountID], ACC.[AccountNo], ACC.[AccountName], DST.[GL_LocationID], DST.[Description], DST.[Amount], DST.[ForeignAmount], DST.[CurrencyID] "
         strSQL += " FROM [FMS_InvoiceDistribution] DST "
-        strSQL += " LEFT JOIN [FMS_Account] ACC ON ACC.[ID] = DST.[GL_AccountID] "
+        strSQL += " LEFT JOIN [FMS_GL_Account] GLA ON GLA.[ID] = DST.[GL_AccountID] "
+        strSQL += " LEFT JOIN [FMS_Account] ACC ON ACC.[ID] = GLA.[AccountID] "
         strSQL += " WHERE DST.[InvoiceHeaderID] = " & typInvoice.ID
         Return strSQL
     End Function

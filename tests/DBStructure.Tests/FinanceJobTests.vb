@@ -110,14 +110,22 @@ Public Class FinanceJobTests
     Public Sub SaveInvoice_OfTwoLines_IsPostedToTheDebtorsBalance()
         StartWithNewDatabase("FinanceSaveInvoiceTest")
         Dim lDebtorID As Long = AddDebtor("C200", "Harbour Traders")
+        ' The sales account, as a user sets up the chart of accounts: the account, its GL account.
+        With gtypConnection.dbcConnector
+            Assert.True(.ExecSQL("INSERT INTO [FMS_Account] ([AccountNo], [AccountName]) VALUES ('4100', 'Storage income')"))
+            Assert.True(.ExecSQL("INSERT INTO [FMS_GL_Account] ([AccountID], [GL_AccountNo]) VALUES (@AccountID, '4100')", New Hashtable From {{"@AccountID", .Identity}}))
+        End With
 
         Dim typInvoice As New cls_FMS_InvoiceHeader With {
             .Type_InvCred = DBStructure.clsParamVar.GetID(gtypConnection, "INVOICE_RECORD_TYPE", eInvoiceRecordType.Invoice), .DateField1 = #12/5/2026#,
             .CustID = lDebtorID, .CustCode = "C200", .CustName = "Harbour Traders", .SubTotal = 300D, .TotalTax = 30D, .TotalAmount = 330D,
             .InvoiceLines = {New cls_FMS_InvoiceLines With {.LineID = 1, .Qty = 2, .Amount = 100, .TextField1 = "Pallet storage"},
-                             New cls_FMS_InvoiceLines With {.LineID = 2, .Qty = 1, .Amount = 100, .TextField1 = "Handling"}}}
+                             New cls_FMS_InvoiceLines With {.LineID = 2, .Qty = 1, .Amount = 100, .TextField1 = "Handling"}},
+            .InvoiceDistributions = {New cls_FMS_InvoiceDistribution With {.GL_AccountID = 1, .GL_LocationID = 1, .Amount = 300, .Description = "Storage and handling"}}}
         Assert.True(DBStructure.clsInvoice.SaveInvoice(typInvoice, gtypConnection), gchlHandler.GetMessageHistory())
         Assert.Equal(2, DBStructure.clsInvoice.GetInvoiceLines(typInvoice.ID, gtypConnection).Count)
+        Dim dtvDistributions As DataView = DBStructure.clsInvoice.GetGLDistributions(typInvoice, gtypConnection)
+        Assert.Equal("4100|Storage income|300", dtvDistributions(0)("AccountNo") & "|" & dtvDistributions(0)("AccountName") & "|" & CDec(dtvDistributions(0)("Amount")))
 
         Dim dtbInvoices As New DataTable
         dtbInvoices.Columns.Add("ID", GetType(Long))
@@ -169,6 +177,8 @@ Public Class FinanceJobTests
                                      New cls_FMS_CreditorInvoiceDist With {.GL_AccountID = 1, .GL_LocationID = 1, .Amount = 20D, .Description = "GST"}}}
         Assert.True(DBStructure.clsCreditorInvoice.InsertFMS_CreditorInvoice(typInvoice, gtypConnection), gchlHandler.GetMessageHistory())
         Assert.Equal("CI00000001", DBStructure.clsCreditorInvoice.GetFMS_CreditorInvoice(typInvoice.ID, gtypConnection).InvoiceNo)
+        Assert.Equal("Fuel Supplies", DBStructure.clsCreditor.GetCreditor(lCreditorID, gtypConnection).Name)
+        Assert.Equal("", gchlHandler.GetMessageHistory())
 
         Dim typVariables As New DBStructure.clsCreditorInvoiceUpdate_Variables(gtypConnection)
         Assert.True(DBStructure.clsCreditorInvoiceUpdate.ValidateVariables(typVariables, gtypConnection), gchlHandler.GetMessageHistory())
