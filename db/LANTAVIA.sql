@@ -9216,6 +9216,7 @@ INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('RECON
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('RECORD_LOCK_TYPE', '31', 'Debtor Journal', 31)
 -- The messages the finance paths show.
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsCreditorInvoiceUpdate_BASNotSetUp', 'Creditor invoices cannot be updated: the BAS document types and the BAS categories G14 and G18 are not set up.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsTax_1', 'The default tax %V1% is not set up.')
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsCreditorInvoiceUpdate_PeriodClosed', 'Creditor invoice %V1% was not updated: its GL period is closed for creditor invoices.')
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsCreditorInvoice_1', 'The invoice was changed by another user; it was not cancelled.')
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('TradeCreditorAccount_1', 'The trade creditors GL location is not set up.')

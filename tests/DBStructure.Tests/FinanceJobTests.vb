@@ -323,8 +323,8 @@ Public Class FinanceJobTests
     End Function
 
     ''' <summary>
-    ''' Starts the client on a new database of its own, with the GL year July 2026 to June 2027 and
-    ''' its periods November and December 2026 (IDs 1 and 2).
+    ''' Starts the client on a new database of its own, with the GL year July 2026 to June 2027, its
+    ''' periods November and December 2026 (IDs 1 and 2) and GST at 10% as the default tax.
     ''' </summary>
     Private Shared Sub StartWithNewDatabase(ByVal sDatabaseName As String)
         Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
@@ -344,6 +344,9 @@ Public Class FinanceJobTests
                 Assert.True(.ExecSQL("INSERT INTO [FMS_GL_Calendar] ([YearID], [GLPeriod], [PeriodName], [PeriodShortName], [PeriodStartDate], [PeriodEndDate]) VALUES (1, @Period, @Name, @ShortName, @Start, @End)",
                                      New Hashtable From {{"@Period", CStr(dtStart.Month - 6)}, {"@Name", MonthName(dtStart.Month)}, {"@ShortName", dtStart.ToString("MMM yy")}, {"@Start", dtStart}, {"@End", dtStart.AddMonths(1).AddDays(-1)}}))
             Next
+            ' The tax: GST at 10%, and the company's default BAS tax pointing at it.
+            Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TAX', 'GST', 'Goods and services tax', 10)"))
+            Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [FlagField1]) VALUES ('BAS_DEFAULT_TAX', 'BAS_GST', 'Default tax', @TaxID, 1)", New Hashtable From {{"@TaxID", .Identity}}))
         End With
     End Sub
 
