@@ -9147,10 +9147,10 @@ CREATE TABLE [WMS_ServiceCreditLine] (
 GO
 
 
--- Finance seed: the number series of invoices, credit notes, creditor invoices, journals, cash
--- receipts, bulk creditor payments and bank reconciliations (clsCommonFunctions.GenerateNumber:
--- NumField1 the length, NumField2 the first number, TextField1/TextField2 the table and column,
--- TextField3 the prefix).
+-- Finance seed: the number series of invoices, credit notes, invoice runs, creditor invoices and
+-- adjustment notes, debtor and creditor journals, cash receipts, bank deposits, bulk creditor
+-- payments and bank reconciliations (clsCommonFunctions.GenerateNumber: NumField1 the length,
+-- NumField2 the first number, TextField1/TextField2 the table and column, TextField3 the prefix).
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3], [TextField4]) VALUES ('AUTO_NUMBER', 'INVOICE', 'Invoice number', 8, 1, 'FMS_InvoiceHeader', 'InvoiceNo', '', '')
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3], [TextField4]) VALUES ('AUTO_NUMBER', 'CREDIT_NOTES', 'Credit note number', 8, 1, 'FMS_InvoiceHeader', 'InvoiceNo', 'CN', '')
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3], [TextField4]) VALUES ('AUTO_NUMBER', 'INVOICE_RUN', 'Invoice run number', 6, 1, 'FMS_InvoiceRun', 'RunNo', 'IR', '')
@@ -9221,6 +9221,42 @@ INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('RECON
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('RECONCILIATION_EXTRA_TYPE', '1', 'Income', 1)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('RECONCILIATION_EXTRA_TYPE', '2', 'Expense', 2)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('RECORD_LOCK_TYPE', '31', 'Debtor Journal', 31)
+-- The BAS (tax report) categories, the labels of eBASCategories as Code (NumField1 1 where the
+-- amounts carry GST, as journal posting reads it), and the BAS document types (eBasDocumentType).
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'G01', 'Total sales', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'G02', 'Export sales', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'G03', 'Other GST-free sales', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'G04', 'Input taxed sales', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'G07', 'Adjustments', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'G10', 'Capital purchases', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'G11', 'Non-capital purchases', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'G13', 'Purchases for making input taxed sales', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'G14', 'Purchases without GST in the price', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'G15', 'Estimated purchases for private use or not income tax deductible', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'G18', 'Adjustments', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'W01', 'Total salary, wages and other payments', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'W02', 'Amount withheld from payments shown at W1', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'W03', 'Amount withheld from investment distributions where no TFN is quoted', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'W04', 'Amount withheld from payments where no ABN is quoted', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', '01C', 'Wine equalisation tax payable', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', '01D', 'Wine equalisation tax refundable', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', '01E', 'Luxury car tax payable', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', '01F', 'Luxury car tax refundable', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', '01G', 'Credit from PAYG income tax instalment variation', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', '05A', 'PAYG income tax instalment', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', '05B', 'Credit from PAYG income tax instalment variation', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', '06A', 'FBT instalment', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', '06B', 'Credit from FBT instalment variation', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', '007', 'Deferred company or fund instalment', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', '07C', 'Fuel tax credit over claim', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', '07D', 'Fuel tax credit', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_DOCUMENT_TYPE', '0', 'Manual BAS', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_DOCUMENT_TYPE', '1', 'Debtor Invoice', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_DOCUMENT_TYPE', '2', 'Creditor Invoice', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_DOCUMENT_TYPE', '3', 'Debtor Adjustment Note', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_DOCUMENT_TYPE', '4', 'Creditor Adjustment Note', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_DOCUMENT_TYPE', '5', 'Bank Reconciliation Extra Item', 5)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_DOCUMENT_TYPE', '6', 'Prompt Payment', 6)
 -- The messages the finance paths show.
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsCreditorInvoiceUpdate_BASNotSetUp', 'Creditor invoices cannot be updated: the BAS document types and the BAS categories G14 and G18 are not set up.')
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsTax_1', 'The default tax %V1% is not set up.')
@@ -9254,42 +9290,6 @@ INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('CancelPreviewJournal_1
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('CancelPreviewJournal_2', 'The journal was not found.')
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('GLPeriod_Generic_3', 'The GL period is closed.')
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsImport_1', 'The budget file spans more than one GL year; import one year at a time.')
--- The BAS (tax report) categories, the labels of eBASCategories as Code (NumField1 1 where the
--- amounts carry GST, as journal posting reads it), and the BAS document types by the values the
--- creditor invoice posting (2, 4), bank reconciliation (5), prompt payment (6) and journal
--- posting (0) look them up by in NumField1.
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'G01', 'Total sales', 1)
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'G02', 'Export sales', 0)
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'G03', 'Other GST-free sales', 0)
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'G04', 'Input taxed sales', 0)
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'G07', 'Adjustments', 1)
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'G10', 'Capital purchases', 1)
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'G11', 'Non-capital purchases', 1)
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'G13', 'Purchases for making input taxed sales', 0)
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'G14', 'Purchases without GST in the price', 0)
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'G15', 'Estimated purchases for private use or not income tax deductible', 1)
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'G18', 'Adjustments', 1)
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'W01', 'Total salary, wages and other payments', 0)
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'W02', 'Amount withheld from payments shown at W1', 0)
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'W03', 'Amount withheld from investment distributions where no TFN is quoted', 0)
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', 'W04', 'Amount withheld from payments where no ABN is quoted', 0)
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', '01C', 'Wine equalisation tax payable', 0)
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', '01D', 'Wine equalisation tax refundable', 0)
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', '01E', 'Luxury car tax payable', 0)
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', '01F', 'Luxury car tax refundable', 0)
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', '01G', 'Credit from PAYG income tax instalment variation', 0)
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', '05A', 'PAYG income tax instalment', 0)
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', '05B', 'Credit from PAYG income tax instalment variation', 0)
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', '06A', 'FBT instalment', 0)
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', '06B', 'Credit from FBT instalment variation', 0)
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', '007', 'Deferred company or fund instalment', 0)
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', '07C', 'Fuel tax credit over claim', 0)
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_CATEGORY', '07D', 'Fuel tax credit', 0)
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_DOCUMENT_TYPE', '0', 'Manual BAS Entry', 0)
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_DOCUMENT_TYPE', '2', 'Creditor Invoice', 2)
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_DOCUMENT_TYPE', '4', 'Creditor Adjustment Note', 4)
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_DOCUMENT_TYPE', '5', 'Bank Reconciliation Extra Item', 5)
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BAS_DOCUMENT_TYPE', '6', 'Prompt Payment', 6)
 GO
 
 -- Manufacturing: BOM, jobs, batch cards
