@@ -4,7 +4,9 @@ Imports LANTAVIA.Enums
 
 ''' <summary>
 ''' Finance (job 26): general journals saved and posted to the GL's monthly and yearly movements;
-''' debtor invoices and credit notes saved and posted to the debtors ledger.
+''' debtor invoices and credit notes saved and posted to the debtors ledger; invoice runs; creditor
+''' invoices entered and posted; cash receipts; debtor journals posted; bank reconciliations saved
+''' with their lines; GL budget files imported. Each test starts the client on a new database.
 ''' </summary>
 Public Class FinanceJobTests
 
