@@ -901,6 +901,7 @@ CREATE TABLE [MFG_WorkCentre] (
     [OverheadPerc] decimal(18,6) NOT NULL DEFAULT 0,
     [Offsite] int NOT NULL DEFAULT 0,
     [ReportSequence] int NOT NULL DEFAULT 0,
+    [TypeID] bigint NOT NULL DEFAULT 0,
     [IsAutoComplete] int NOT NULL DEFAULT 0,
     [Active] int NOT NULL DEFAULT 1
 )
@@ -2718,6 +2719,7 @@ CREATE TABLE [SyncConfigProcess] (
     [RunModeId] bigint NOT NULL DEFAULT 0,
     [SequenceNo] int NOT NULL DEFAULT 0,
     [MethodName] nvarchar(255) NULL,
+    [GUID] uniqueidentifier NOT NULL DEFAULT (NEWID()),
     [LastUpdated] datetime NULL
 )
 GO
@@ -10942,6 +10944,9 @@ CREATE TABLE [Support_Notes] (
     [PriorityID] bigint NOT NULL DEFAULT 0,
     [ClassID] bigint NOT NULL DEFAULT 0,
     [StatusID] bigint NOT NULL DEFAULT 0,
+    [CodeID] bigint NOT NULL DEFAULT 0,
+    [ProgressionStatusID] bigint NOT NULL DEFAULT 0,
+    [SupplierID] bigint NOT NULL DEFAULT 0,
     [FinStatusID] bigint NOT NULL DEFAULT 0,
     [ModDescription] nvarchar(max) NULL,
     [ModDetailDescription] nvarchar(max) NULL,
