@@ -228,7 +228,7 @@ Public Class FinanceJobTests
     End Sub
 
     <Fact>
-    Public Sub BankReconciliation_IsSavedWithItsLines_AndResavedWithNewOnes()
+    Public Sub BankReconciliation_IsSavedWithItsLines_ResavedWithNewOnes_AndRefusedWithoutItsStatementNo()
         StartWithNewDatabase("FinanceBankRecTest")
         DBStructure.clsBankRecVariables.Initialised = False
         DBStructure.clsBankRecVariables.Initialise(gtypConnection)
@@ -249,6 +249,11 @@ Public Class FinanceJobTests
         Assert.True(DBStructure.clsBankReconciliation.SaveBankReconciliation(typBankRec, {typLines(1)}, gtypConnection), gchlHandler.GetMessageHistory())
         Assert.Equal({"1|2"}, ReadLines("SELECT [BankReconciliationID], [ReferenceID] FROM [FMS_BankReconciliation_Detail] ORDER BY [ID]"))
         Assert.Equal("BR00000001|1055", ReadLines("SELECT [ReconciliationNo], [ClosingBalance] FROM [FMS_BankReconciliation]").Single())
+
+        ' One without its statement number is refused, its lines with it.
+        Assert.False(DBStructure.clsBankReconciliation.SaveBankReconciliation(New cls_FMS_BankReconciliation With {.StatementDate = #12/31/2026#, .BankAccountID = 1}, {typLines(0)}, gtypConnection))
+        Assert.Contains("[StatementNo] cannot be empty.", gchlHandler.GetMessageHistory())
+        Assert.Equal({"1|2"}, ReadLines("SELECT [BankReconciliationID], [ReferenceID] FROM [FMS_BankReconciliation_Detail] ORDER BY [ID]"))
     End Sub
 
     <Fact>
