@@ -10,6 +10,7 @@ public enum eJournalStatus
     // Names the callers use for the members above.
     JS_CANCELLED = Cancelled, JS_DISTRIBUTED = Distributed, JS_ENTERED = Entered,
     JS_UPDATED = Updated,
-    // Members the callers use that the list above did not hold.
-    Saved = 4, Reversed = 5, Open = 6
+    // A posted journal is Updated (Saved); a reversed one is open to posting again (Reversed, Open),
+    // as the creditor journal's Open/Updated pair and the debtor journal's Reversed/Saved pair set it.
+    Saved = Updated, Reversed = Entered, Open = Entered
 }

@@ -221,6 +221,7 @@ Public Class FinanceJobTests
 
         typJournal = DBStructure.clsDebtorJournal.GetFMS_DebtorJournal(typJournal.ID, gtypConnection)
         Assert.Equal("DJ00000001|2|1", typJournal.JournalNo & "|" & typJournal.GLPeriodID & "|" & typJournal.JournalUpdated)
+        Assert.Equal(DBStructure.clsJournalStatus.JournalStatusID(eJournalStatus.Updated, gtypConnection), typJournal.StatusID)
         With gtypConnection.dbcConnector
             Assert.Equal(-25.5D, CDec(.GetDataSet("SELECT [CurrentBalance] FROM [Debtor] WHERE [ID] = " & lDebtorID).Tables(0).Rows(0)(0)))
             Assert.Equal(-25.5D, CDec(.GetDataSet("SELECT [TransactionAmount] FROM [FMS_DebtorTransaction]").Tables(0).Rows.Cast(Of DataRow).Single()(0)))
