@@ -4,7 +4,9 @@ Imports LANTAVIA.Enums
 
 ''' <summary>
 ''' Finance (job 26): general journals saved and posted to the GL's monthly and yearly movements;
-''' debtor invoices and credit notes saved and posted to the debtors ledger.
+''' debtor invoices and credit notes saved and posted to the debtors ledger; invoice runs; creditor
+''' invoices entered and posted; cash receipts; debtor journals posted; bank reconciliations saved
+''' with their lines; GL budget files imported. Each test starts the client on a new database.
 ''' </summary>
 Public Class FinanceJobTests
 
@@ -67,15 +69,14 @@ Public Class FinanceJobTests
     Public Sub InvoiceUpdate_PostsInvoicesAndCreditNotesToTheDebtor_AndLeavesOneInAClosedPeriod()
         StartWithNewDatabase("FinanceInvoiceTest")
 
-        ' Set up first: 30-day trading terms, a debtor on them, the BAS category of total sales, a BAS
-        ' quarter, and November closed for debtors invoicing. Then the invoices entered: INV1 and
-        ' credit note CN1 in December, INV2 in November.
+        ' Set up first: 30-day trading terms, a debtor on them, a BAS quarter, and November closed
+        ' for debtors invoicing. Then the invoices entered: INV1 and credit note CN1 in December,
+        ' INV2 in November.
         Dim lTermsID, lG01ID As Long
         With gtypConnection.dbcConnector
             Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRADING_TERMS', '30D', '30 days', 30)"))
             lTermsID = .Identity
-            Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description]) VALUES ('BAS_CATEGORY', 'G01', 'Total sales')"))
-            lG01ID = .Identity
+            lG01ID = DBStructure.clsBASCategory.GetBASCategoryID(eBASCategories.G01, gtypConnection)
             Assert.True(.ExecSQL("INSERT INTO [Debtor] ([DebtorNo], [DebtorName], [TermsID]) VALUES ('C100', 'Coastal Freight', @TermsID)", New Hashtable From {{"@TermsID", lTermsID}}))
             Assert.True(.ExecSQL("INSERT INTO [FMS_BAS_Calendar] ([PeriodStartDate], [PeriodEndDate]) VALUES (@Start, @End)", New Hashtable From {{"@Start", #10/1/2026#}, {"@End", #12/31/2026#}}))
             Assert.True(.ExecSQL("UPDATE [FMS_GL_Calendar] SET [DebtorsInvoicingStatusID] = @Closed WHERE [ID] = 1",
@@ -107,9 +108,231 @@ Public Class FinanceJobTests
         End With
     End Sub
 
+    <Fact>
+    Public Sub SaveInvoice_OfTwoLines_IsPostedToTheDebtorsBalance()
+        StartWithNewDatabase("FinanceSaveInvoiceTest")
+        Dim lDebtorID As Long = AddDebtor("C200", "Harbour Traders")
+        ' The sales account, as a user sets up the chart of accounts: the account, its GL account.
+        With gtypConnection.dbcConnector
+            Assert.True(.ExecSQL("INSERT INTO [FMS_Account] ([AccountNo], [AccountName]) VALUES ('4100', 'Storage income')"))
+            Assert.True(.ExecSQL("INSERT INTO [FMS_GL_Account] ([AccountID], [GL_AccountNo]) VALUES (@AccountID, '4100')", New Hashtable From {{"@AccountID", .Identity}}))
+        End With
+
+        Dim typInvoice As New cls_FMS_InvoiceHeader With {
+            .Type_InvCred = DBStructure.clsParamVar.GetID(gtypConnection, "INVOICE_RECORD_TYPE", eInvoiceRecordType.Invoice), .DateField1 = #12/5/2026#,
+            .CustID = lDebtorID, .CustCode = "C200", .CustName = "Harbour Traders", .SubTotal = 300D, .TotalTax = 30D, .TotalAmount = 330D,
+            .InvoiceLines = {New cls_FMS_InvoiceLines With {.LineID = 1, .Qty = 2, .Amount = 100, .TextField1 = "Pallet storage"},
+                             New cls_FMS_InvoiceLines With {.LineID = 2, .Qty = 1, .Amount = 100, .TextField1 = "Handling"}},
+            .InvoiceDistributions = {New cls_FMS_InvoiceDistribution With {.GL_AccountID = 1, .GL_LocationID = 1, .Amount = 300, .Description = "Storage and handling"}}}
+        Assert.True(DBStructure.clsInvoice.SaveInvoice(typInvoice, gtypConnection), gchlHandler.GetMessageHistory())
+        Assert.Equal(2, DBStructure.clsInvoice.GetInvoiceLines(typInvoice.ID, gtypConnection).Count)
+        Dim dtvDistributions As DataView = DBStructure.clsInvoice.GetGLDistributions(typInvoice, gtypConnection)
+        Assert.Equal("4100|Storage income|300", dtvDistributions(0)("AccountNo") & "|" & dtvDistributions(0)("AccountName") & "|" & CDec(dtvDistributions(0)("Amount")))
+
+        Dim dtbInvoices As New DataTable
+        dtbInvoices.Columns.Add("ID", GetType(Long))
+        dtbInvoices.Rows.Add(typInvoice.ID)
+        Assert.True(DBStructure.clsInvoiceUpdate.GenerateInvoiceUpdate(dtbInvoices, New ProgressBar, New Label, gtypConnection, False), gchlHandler.GetMessageHistory())
+        Assert.Equal(330D, CDec(gtypConnection.dbcConnector.GetDataSet("SELECT [CurrentBalance] FROM [Debtor] WHERE [ID] = " & lDebtorID).Tables(0).Rows(0)(0)))
+    End Sub
+
+    <Fact>
+    Public Sub InvoiceRun_MakesAnInvoiceOfEachPreInvoice_AndIsFlaggedInvoiced()
+        StartWithNewDatabase("FinanceInvoiceRunTest")
+        Dim lDebtorID As Long = AddDebtor("C300", "Inland Storage")
+
+        Dim typRun As New cls_FMS_InvoiceRun With {.RunTypeID = DBStructure.clsParamVar.GetID(gtypConnection, "INVOICE_RUN_TYPE", eInvoiceRunType.Consignment), .RunDate = #12/20/2026#, .FromDate = #12/1/2026#, .UpToDate = #12/19/2026#}
+        Assert.True(DBStructure.clsInvoiceRun.InsertFMS_InvoiceRun(typRun, gtypConnection, "(" & DBStructure.clsCommonFunctions.GenerateNumber(DBStructure.clsAutoNumber.InvoiceRun, gtypConnection) & ")"), gchlHandler.GetMessageHistory())
+        Dim lRunID As Long = gtypConnection.dbcConnector.Identity
+        ' The run's pre-invoices, as the pre-invoicing of the consignments writes them: two, a line each.
+        Dim lstInfo As New List(Of cls_InvoiceInfo)
+        With gtypConnection.dbcConnector
+            For Each decAmount As Decimal In {55D, 110D}
+                Assert.True(.ExecSQL("INSERT INTO [FMS_PreInvoiceHeader] ([InvoiceRunID], [CustID], [CustCode], [CustName], [Type_InvCred], [SubTotal], [TotalTax], [TotalAmount]) VALUES (@RunID, @DebtorID, 'C300', 'Inland Storage', @TypeID, @Net, @Tax, @Gross)",
+                                     New Hashtable From {{"@RunID", lRunID}, {"@DebtorID", lDebtorID}, {"@TypeID", DBStructure.clsParamVar.GetID(gtypConnection, "INVOICE_RECORD_TYPE", eInvoiceRecordType.Invoice)}, {"@Net", decAmount / 1.1D}, {"@Tax", decAmount / 11D}, {"@Gross", decAmount}}))
+                lstInfo.Add(New cls_InvoiceInfo With {.ID = gtypConnection.dbcConnector.Identity})
+                Assert.True(.ExecSQL("INSERT INTO [FMS_PreInvoiceLines] ([PreInvoiceHeaderID], [LineID], [Qty], [Amount], [Notes]) VALUES (@HeaderID, 1, 1, @Gross, 'Freight')", New Hashtable From {{"@HeaderID", lstInfo.Last.ID}, {"@Gross", decAmount}}))
+            Next
+        End With
+
+        Assert.True(DBStructure.clsInvoice.CreateInvoice(lRunID, #12/20/2026#, lstInfo.ToArray, New ProgressBar, New Label, gtypConnection), gchlHandler.GetMessageHistory())
+        With gtypConnection.dbcConnector
+            Dim dtbInvoices As DataTable = .GetDataSet("SELECT [InvoiceNo], [InvoiceRunID], [TotalAmount] FROM [FMS_InvoiceHeader] ORDER BY [ID]").Tables(0)
+            Assert.Equal({"00000001|" & lRunID & "|55", "00000002|" & lRunID & "|110"}, dtbInvoices.Rows.Cast(Of DataRow).Select(Function(r) r(0) & "|" & r(1) & "|" & CDec(r(2))))
+            Assert.Equal(2, .GetDataSet("SELECT [ID] FROM [FMS_InvoiceLines]").Tables(0).Rows.Count)
+            Assert.Equal(0, .GetDataSet("SELECT [ID] FROM [FMS_PreInvoiceHeader]").Tables(0).Rows.Count)
+        End With
+        Assert.Equal("IR000001|1", DBStructure.clsInvoiceRun.GetFMS_InvoiceRun(lRunID, gtypConnection).RunNo & "|" & CInt(DBStructure.clsInvoiceRun.GetFMS_InvoiceRun(lRunID, gtypConnection).Invoiced))
+    End Sub
+
+    <Fact>
+    Public Sub CreditorInvoice_IsEnteredWithItsNumber_AndPostedToTheCreditor()
+        StartWithNewDatabase("FinanceCreditorInvoiceTest")
+        Dim lCreditorID As Long = AddCreditor("S100", "Fuel Supplies")
+        Dim lG11ID As Long = DBStructure.clsBASCategory.GetBASCategoryID(eBASCategories.G11, gtypConnection)
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [FMS_BAS_Calendar] ([PeriodStartDate], [PeriodEndDate]) VALUES (@Start, @End)", New Hashtable From {{"@Start", #10/1/2026#}, {"@End", #12/31/2026#}}))
+
+        Dim typInvoice As New cls_FMS_CreditorInvoice With {
+            ._AutoInvoiceNo = True, .AdjustNoteFlag = eCreditorInvoiceRecType.Invoice, .CreditorID = lCreditorID, .InvoiceRef = "F-7781", .InvoiceDate = #12/8/2026#,
+            .NettAmount = 200D, .TaxAmount = 20D, .GrossAmount = 220D, .BasCategoryID = lG11ID,
+            .InvoiceDistributions = {New cls_FMS_CreditorInvoiceDist With {.GL_AccountID = 2, .GL_LocationID = 1, .Amount = 200D, .Description = "Diesel"},
+                                     New cls_FMS_CreditorInvoiceDist With {.GL_AccountID = 1, .GL_LocationID = 1, .Amount = 20D, .Description = "GST"}}}
+        Assert.True(DBStructure.clsCreditorInvoice.InsertFMS_CreditorInvoice(typInvoice, gtypConnection), gchlHandler.GetMessageHistory())
+        Assert.Equal("CI00000001", DBStructure.clsCreditorInvoice.GetFMS_CreditorInvoice(typInvoice.ID, gtypConnection).InvoiceNo)
+        Assert.Equal("Fuel Supplies", DBStructure.clsCreditor.GetCreditor(lCreditorID, gtypConnection).Name)
+        Assert.Equal("", gchlHandler.GetMessageHistory())
+
+        Dim typVariables As New DBStructure.clsCreditorInvoiceUpdate_Variables(gtypConnection)
+        Assert.True(DBStructure.clsCreditorInvoiceUpdate.ValidateVariables(typVariables, gtypConnection), gchlHandler.GetMessageHistory())
+        Assert.True(New DBStructure.clsCreditorInvoiceUpdate(gtypConnection).UpdateInvoice(typVariables, typInvoice.ID, False, gtypConnection, New ProgressBar, True), gchlHandler.GetMessageHistory())
+        With gtypConnection.dbcConnector
+            Assert.Equal(220D, CDec(.GetDataSet("SELECT [CurrentBalance] FROM [Creditor] WHERE [ID] = " & lCreditorID).Tables(0).Rows(0)(0)))
+            Assert.Equal("1|" & lG11ID & "|200|20", String.Join("|", .GetDataSet("SELECT [BASPeriodID], [BASCategoryID], [NetAmount], [GSTAmount] FROM [FMS_BAS_Detail]").Tables(0).Rows.Cast(Of DataRow).Single().ItemArray.Select(Function(o) CDec(o))))
+        End With
+    End Sub
+
+    <Fact>
+    Public Sub CashReceipt_IsEnteredWithItsNumberAndLine_AndLowersTheDebtorsBalance()
+        StartWithNewDatabase("FinanceCashReceiptTest")
+        Dim lDebtorID As Long = AddDebtor("C400", "Bayside Imports")
+
+        Dim typReceipt As New cls_FMS_CashReceiptsHeader With {.CustomerID = lDebtorID, .ReceiptDate = #12/14/2026#, .TotalAmount = 110D, .PaymentReference = "EFT 5521",
+            .Details = {New cls_FMS_CashReceiptsLines With {.DocRefTypeID = DBStructure.clsParamVar.GetID(gtypConnection, "DOCUMENT_REF_TYPE", eDocumentReferenceType.UnAllocatedCash), .AmountPaid = 110D}}}
+        Assert.True(DBStructure.clsCommonFunctions.CompleteTransaction(gtypConnection, DBStructure.clsCashReceipt.GetSQL_InsertCashReceipt(typReceipt, True, 2, gtypConnection, False)), gchlHandler.GetMessageHistory())
+
+        typReceipt = DBStructure.clsCashReceipt.GetCashReceiptDetail(1, gtypConnection)
+        Assert.Equal("CR00000001|110|1", typReceipt.ReceiptNo & "|" & typReceipt.TotalAmount & "|" & typReceipt.Details.Length)
+        Assert.Equal(-110D, CDec(gtypConnection.dbcConnector.GetDataSet("SELECT [CurrentBalance] FROM [Debtor] WHERE [ID] = " & lDebtorID).Tables(0).Rows(0)(0)))
+    End Sub
+
+    <Fact>
+    Public Sub DebtorJournal_IsEnteredAndPostedToTheDebtor()
+        StartWithNewDatabase("FinanceDebtorJournalTest")
+        Dim lDebtorID As Long = AddDebtor("C500", "Ridge Logistics")
+
+        Dim typJournal As New cls_FMS_DebtorJournal With {.DebtorID = lDebtorID, .JournalDate = #12/16/2026#, .Amount = -25.5, .Reference = "Damaged carton",
+            .StatusID = DBStructure.clsJournalStatus.JournalStatusID(eJournalStatus.Entered, gtypConnection),
+            .JournalDistributions = {New cls_FMS_DebtorJournalDist With {.GL_AccountID = 2, .GL_LocationID = 1, .Amount = 25.5}}}
+        Assert.True(DBStructure.clsDebtorJournal.InsertFMS_DebtorJournal(typJournal, gtypConnection), gchlHandler.GetMessageHistory())
+        Dim dtbJournals As New DataTable
+        dtbJournals.Columns.Add("ID", GetType(Long))
+        dtbJournals.Rows.Add(typJournal.ID)
+        Assert.True(DBStructure.clsDebtorJournalUpdate.GenerateJournalUpdate(dtbJournals, gtypConnection), gchlHandler.GetMessageHistory())
+
+        typJournal = DBStructure.clsDebtorJournal.GetFMS_DebtorJournal(typJournal.ID, gtypConnection)
+        Assert.Equal("DJ00000001|2|1", typJournal.JournalNo & "|" & typJournal.GLPeriodID & "|" & typJournal.JournalUpdated)
+        Assert.Equal(DBStructure.clsJournalStatus.JournalStatusID(eJournalStatus.Updated, gtypConnection), typJournal.StatusID)
+        With gtypConnection.dbcConnector
+            Assert.Equal(-25.5D, CDec(.GetDataSet("SELECT [CurrentBalance] FROM [Debtor] WHERE [ID] = " & lDebtorID).Tables(0).Rows(0)(0)))
+            Assert.Equal(-25.5D, CDec(.GetDataSet("SELECT [TransactionAmount] FROM [FMS_DebtorTransaction]").Tables(0).Rows.Cast(Of DataRow).Single()(0)))
+        End With
+    End Sub
+
+    <Fact>
+    Public Sub BankReconciliation_IsSavedWithItsLines_ResavedWithNewOnes_AndRefusedWithoutItsStatementNo()
+        StartWithNewDatabase("FinanceBankRecTest")
+        DBStructure.clsBankRecVariables.Initialised = False
+        DBStructure.clsBankRecVariables.Initialise(gtypConnection)
+        Dim lReceiptTypeID As Long = DBStructure.clsBankRecVariables.BankRecReferenceType_CashReceipt.ID
+
+        Dim typBankRec As New cls_FMS_BankReconciliation With {.StatementNo = "ST-12", .StatementDate = #12/31/2026#, .OpeningDate = #12/1/2026#, .OpeningBalance = 1000, .ClosingBalance = 1165,
+                                                              .BankAccountID = 1, .GLAccountID = 1, .BankDeposits = 165, .StatusID = DBStructure.clsBankRecVariables.BankRecStatusID_Entered}
+        Dim typLines = {New cls_FMS_BankReconciliation_Detail With {.ReferenceTypeID = lReceiptTypeID, .ReferenceID = 1, .StatementDate = #12/31/2026#},
+                        New cls_FMS_BankReconciliation_Detail With {.ReferenceTypeID = lReceiptTypeID, .ReferenceID = 2, .StatementDate = #12/31/2026#}}
+        Assert.True(DBStructure.clsBankReconciliation.SaveBankReconciliation(typBankRec, typLines, gtypConnection), gchlHandler.GetMessageHistory())
+        Assert.NotEqual(0L, DBStructure.clsBankRecVariables.BankRecStatusID_Entered)
+        typBankRec = DBStructure.clsFMS_BankReconciliation.GetFMS_BankReconciliation(typBankRec.ID, gtypConnection)
+        Assert.Equal("BR00000001|ST-12|1165", typBankRec.ReconciliationNo & "|" & typBankRec.StatementNo & "|" & typBankRec.ClosingBalance)
+        Assert.Equal({"1|1", "1|2"}, ReadLines("SELECT [BankReconciliationID], [ReferenceID] FROM [FMS_BankReconciliation_Detail] ORDER BY [ID]"))
+
+        ' Saved again with one line: its lines are replaced, its number stays.
+        typBankRec.ClosingBalance = 1055
+        Assert.True(DBStructure.clsBankReconciliation.SaveBankReconciliation(typBankRec, {typLines(1)}, gtypConnection), gchlHandler.GetMessageHistory())
+        Assert.Equal({"1|2"}, ReadLines("SELECT [BankReconciliationID], [ReferenceID] FROM [FMS_BankReconciliation_Detail] ORDER BY [ID]"))
+        Assert.Equal("BR00000001|1055", ReadLines("SELECT [ReconciliationNo], [ClosingBalance] FROM [FMS_BankReconciliation]").Single())
+
+        ' One without its statement number is refused, its lines with it.
+        Assert.False(DBStructure.clsBankReconciliation.SaveBankReconciliation(New cls_FMS_BankReconciliation With {.StatementDate = #12/31/2026#, .BankAccountID = 1}, {typLines(0)}, gtypConnection))
+        Assert.Contains("[StatementNo] cannot be empty.", gchlHandler.GetMessageHistory())
+        Assert.Equal({"1|2"}, ReadLines("SELECT [BankReconciliationID], [ReferenceID] FROM [FMS_BankReconciliation_Detail] ORDER BY [ID]"))
+    End Sub
+
+    <Fact>
+    Public Sub BudgetImport_OfTwoLines_SetsTheMonthlyBudgetsAndTheYearsBudgets()
+        StartWithNewDatabase("FinanceBudgetImportTest")
+        With gtypConnection.dbcConnector
+            For Each sAccountNo As String In {"6100", "6200"}
+                Assert.True(.ExecSQL("INSERT INTO [FMS_GL_Account] ([GL_AccountNo]) VALUES (@No)", New Hashtable From {{"@No", sAccountNo}}))
+            Next
+            Assert.True(.ExecSQL("INSERT INTO [FMS_GL_Location] ([Code], [Description]) VALUES ('HO', 'Head office')"))
+        End With
+        Dim sFile As String = Path.Combine(Path.GetTempPath(), "Budget FY27.csv")
+        File.WriteAllLines(sFile, {"Location,GL Account,Nov 26,Dec 26", "Head office,6100,1500,1750.5", "Head office,6200,300,320"})
+
+        Using clsBudgetImport As New DBStructure.clsImport(enumImportGenDestinationType.budgetImport, gtypConnection)
+            Assert.True(clsBudgetImport.LoadInputFile(sFile), gchlHandler.GetMessageHistory())
+            Assert.True(clsBudgetImport.ProcessImportedTable(New LANTAVIAGrid.XtraDBGridView), gchlHandler.GetMessageHistory())
+            Assert.True(clsBudgetImport.SaveImportedTable(False), gchlHandler.GetMessageHistory())
+        End Using
+        Assert.Equal({"1|1|1500", "2|1|1750.5", "1|2|300", "2|2|320"}, ReadLines("SELECT [GLPeriodID], [GLAccountID], [BudgetAmount] FROM [FMS_GL_MonthlyMovement] ORDER BY [GLAccountID], [GLPeriodID]"))
+        Assert.Equal({"1|1|1", "1|2|1"}, ReadLines("SELECT [GLYearID], [GLAccountID], [GLLocationID] FROM [FMS_GL_Budget] ORDER BY [GLAccountID]"))
+    End Sub
+
+    <Fact>
+    Public Sub AnErrorIsReportedOnce_ForTheCallThatMadeIt_NotByALaterRunRolledBackForItsOwnReason()
+        StartWithNewDatabase("FinanceErrorOnceTest")
+        With gtypConnection.dbcConnector
+            Assert.Null(.GetDataSet("SELECT [ID] FROM [FMS_InvoiceLine]"))
+            Assert.Contains("FMS_InvoiceLine", .GetErrorException.Message)
+            Assert.NotNull(.GetDataSet("SELECT [ID] FROM [FMS_InvoiceLines]"))
+            Assert.Null(.GetErrorException)
+            Assert.Null(.GetDataSet("SELECT [ID] FROM [FMS_InvoiceLine]"))
+        End With
+
+        ' An invoice run whose pre-invoice has no debtor rolls back with no error of its own, so
+        ' the failed query above is not reported for it.
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [FMS_PreInvoiceHeader] ([CustID]) VALUES (0)"))
+        Assert.False(DBStructure.clsInvoice.CreateInvoice(1, #12/20/2026#, {New cls_InvoiceInfo With {.ID = 1}}, New ProgressBar, New Label, gtypConnection))
+        Assert.DoesNotContain("FMS_InvoiceLine", gchlHandler.GetMessageHistory())
+    End Sub
+
+    <Fact>
+    Public Sub CreditorInvoiceUpdate_WithoutTheBASSetUp_TellsTheUserInWords()
+        StartWithNewDatabase("FinanceBASNotSetUpTest")
+        Dim typVariables As New DBStructure.clsCreditorInvoiceUpdate_Variables(gtypConnection)
+        typVariables.lG18_ID = 0
+        Assert.False(DBStructure.clsCreditorInvoiceUpdate.ValidateVariables(typVariables, gtypConnection))
+        Assert.Contains("the BAS document types and the BAS categories G14 and G18 are not set up", gchlHandler.GetMessageHistory())
+    End Sub
+
+    ''' <summary>The rows of sSQL, each as its values joined by "|".</summary>
+    Private Shared Function ReadLines(ByVal sSQL As String) As String()
+        Return gtypConnection.dbcConnector.GetDataSet(sSQL).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray.Select(Function(o) If(TypeOf o Is String, o, CStr(CDec(o)))))).ToArray
+    End Function
+
+    ''' <summary>A creditor on 30-day trading terms, as a user enters one.</summary>
+    Private Shared Function AddCreditor(ByVal sCode As String, ByVal sName As String) As Long
+        With gtypConnection.dbcConnector
+            Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRADING_TERMS', '30D', '30 days', 30)"))
+            Dim lTermsID As Long = .Identity
+            Assert.True(.ExecSQL("INSERT INTO [Creditor] ([Code], [Name], [TermsID]) VALUES (@Code, @Name, @TermsID)", New Hashtable From {{"@Code", sCode}, {"@Name", sName}, {"@TermsID", lTermsID}}))
+            Return .Identity
+        End With
+    End Function
+
+    ''' <summary>A debtor on 30-day trading terms, as a user enters one.</summary>
+    Private Shared Function AddDebtor(ByVal sDebtorNo As String, ByVal sName As String) As Long
+        With gtypConnection.dbcConnector
+            Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRADING_TERMS', '30D', '30 days', 30)"))
+            Dim lTermsID As Long = .Identity
+            Assert.True(.ExecSQL("INSERT INTO [Debtor] ([DebtorNo], [DebtorName], [TermsID]) VALUES (@No, @Name, @TermsID)", New Hashtable From {{"@No", sDebtorNo}, {"@Name", sName}, {"@TermsID", lTermsID}}))
+            Return .Identity
+        End With
+    End Function
+
     ''' <summary>
-    ''' Starts the client on a new database of its own, with the GL year July 2026 to June 2027 and
-    ''' its periods November and December 2026 (IDs 1 and 2).
+    ''' Starts the client on a new database of its own, with the GL year July 2026 to June 2027, its
+    ''' periods November and December 2026 (IDs 1 and 2) and GST at 10% as the default tax.
     ''' </summary>
     Private Shared Sub StartWithNewDatabase(ByVal sDatabaseName As String)
         Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
@@ -126,9 +349,12 @@ Public Class FinanceJobTests
             Assert.True(.ExecSQL("INSERT INTO [FMS_GL_Year] ([Code], [StartDate], [EndDate]) VALUES ('FY27', @Start, @End)",
                                  New Hashtable From {{"@Start", #7/1/2026#}, {"@End", #6/30/2027#}}))
             For Each dtStart As Date In {#11/1/2026#, #12/1/2026#}
-                Assert.True(.ExecSQL("INSERT INTO [FMS_GL_Calendar] ([YearID], [GLPeriod], [PeriodName], [PeriodStartDate], [PeriodEndDate]) VALUES (1, @Period, @Name, @Start, @End)",
-                                     New Hashtable From {{"@Period", CStr(dtStart.Month - 6)}, {"@Name", MonthName(dtStart.Month)}, {"@Start", dtStart}, {"@End", dtStart.AddMonths(1).AddDays(-1)}}))
+                Assert.True(.ExecSQL("INSERT INTO [FMS_GL_Calendar] ([YearID], [GLPeriod], [PeriodName], [PeriodShortName], [PeriodStartDate], [PeriodEndDate]) VALUES (1, @Period, @Name, @ShortName, @Start, @End)",
+                                     New Hashtable From {{"@Period", CStr(dtStart.Month - 6)}, {"@Name", MonthName(dtStart.Month)}, {"@ShortName", dtStart.ToString("MMM yy")}, {"@Start", dtStart}, {"@End", dtStart.AddMonths(1).AddDays(-1)}}))
             Next
+            ' The tax: GST at 10%, and the company's default BAS tax pointing at it.
+            Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TAX', 'GST', 'Goods and services tax', 10)"))
+            Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [FlagField1]) VALUES ('BAS_DEFAULT_TAX', 'BAS_GST', 'Default tax', @TaxID, 1)", New Hashtable From {{"@TaxID", .Identity}}))
         End With
     End Sub
 
