@@ -192,6 +192,9 @@ Namespace DevExpress.XtraGrid
         Private Sub BindGrid()
             If _init > 0 Then Exit Sub
             Dim lst = GetList()
+            ' The view raises its focus events once the rows are bound, not from inside the DataGridView's binding.
+            Dim cv = TryCast(_mainView, ColumnView)
+            If cv IsNot Nothing Then cv._syncing += 1
             Try
                 If TypeOf _dataSource Is DataSet AndAlso lst IsNot Nothing Then
                     Grid.DataSource = lst
@@ -202,6 +205,8 @@ Namespace DevExpress.XtraGrid
                 End If
             Catch ex As Exception
                 Grid.DataSource = Nothing
+            Finally
+                If cv IsNot Nothing Then cv._syncing -= 1
             End Try
             If _mainView IsNot Nothing Then _mainView.OnDataSourceChanged()
         End Sub

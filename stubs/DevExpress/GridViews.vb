@@ -197,7 +197,7 @@ Namespace DevExpress.XtraGrid.Views.Base
         Private _pendingColumns As Boolean
         Private _focusedRow As Integer = GridControl.InvalidRowHandle
         Private _focusedColumn As GridColumn
-        Private _syncing As Integer
+        Friend _syncing As Integer
         Private _lastAddedRow As Integer = GridControl.InvalidRowHandle
         Private _hookedList As IBindingList
         Private ReadOnly _expressionCache As New Dictionary(Of String, HashSet(Of Object))
@@ -753,8 +753,10 @@ Namespace DevExpress.XtraGrid.Views.Base
             Finally
                 _syncing -= 1
             End Try
-            If _focusedColumn IsNot Nothing AndAlso Not _focusedColumn.Visible Then _focusedColumn = Nothing
+            ' A focused column hidden or taken out of the view gives way to the column of the grid's current cell.
+            If _focusedColumn IsNot Nothing AndAlso Not (_focusedColumn.Visible AndAlso _columns.Contains(_focusedColumn)) Then _focusedColumn = Nothing
             MoveGridCurrent()
+            If _focusedColumn Is Nothing AndAlso g.CurrentCell IsNot Nothing Then SetFocusedColumnInternal(ColumnOfGridColumn(g.CurrentCell.ColumnIndex))
         End Sub
 
         Private Shared Function HasField(ByVal lst As IList, ByVal sField As String) As Boolean
@@ -804,7 +806,8 @@ Namespace DevExpress.XtraGrid.Views.Base
             Dim g = InnerGrid
             If g IsNot Nothing Then
                 Dim cm = TryCast(g.BindingContext?(g.DataSource, g.DataMember), CurrencyManager)
-                If cm IsNot Nothing Then cm.Refresh()
+                ' A binding list tells the grid of its changes itself; resetting it under Mono leaves the current cell on a row that is gone.
+                If cm IsNot Nothing AndAlso Not TypeOf cm.List Is IBindingList Then cm.Refresh()
                 g.Invalidate()
             End If
             If _focusedRow >= RowCount Then SetFocusedRowInternal(RowCount - 1)
@@ -949,8 +952,10 @@ Namespace DevExpress.XtraGrid.Views.Base
             If _syncing > 0 Then Exit Sub
             Dim g = InnerGrid
             If g Is Nothing OrElse g.CurrentCell Is Nothing Then Exit Sub
-            SetFocusedRowInternal(g.CurrentCell.RowIndex)
-            SetFocusedColumnInternal(ColumnOfGridColumn(g.CurrentCell.ColumnIndex))
+            ' The handlers of the first event may move or clear the current cell.
+            Dim iRow = g.CurrentCell.RowIndex, col = ColumnOfGridColumn(g.CurrentCell.ColumnIndex)
+            SetFocusedRowInternal(iRow)
+            SetFocusedColumnInternal(col)
         End Sub
 
         Private _checkRaised As Boolean
@@ -1047,7 +1052,7 @@ Namespace DevExpress.XtraGrid.Views.Base
                     tb.MaxLength = 32767
                 End If
             End If
-            RaiseEvent ShownEditor(Me, EventArgs.Empty)
+            If _syncing = 0 Then RaiseEvent ShownEditor(Me, EventArgs.Empty)
         End Sub
 
         Private Sub Editor_KeyPress(sender As Object, e As KeyPressEventArgs)
