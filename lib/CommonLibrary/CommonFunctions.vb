@@ -180,10 +180,16 @@ Public Class CommonFunctions
         objColumn.NullText = If(sNullText, "")
     End Sub
 
-    ''' <summary>As above, for a column of grid objGrid.</summary>
+    ''' <summary>
+    ''' As above, for a column of grid objGrid: the column joins the grid's table style (made with
+    ''' the grid's first column), and the grid lays its columns out again.
+    ''' </summary>
     Public Sub SetGridCol(ByVal objColumn As Object, ByVal sMappingName As String, ByVal sHeaderText As String, ByVal iWidth As Integer, ByVal objGrid As Object,
                           ByVal eAlignment As HorizontalAlignment, Optional ByVal sNullText As String = "", Optional ByVal iStyle As Integer = 1)
         SetGridCol(objColumn, sMappingName, sHeaderText, iWidth, eAlignment, sNullText, iStyle)
+        If objGrid.TableStyles.Count = 0 Then objGrid.TableStyles.Add(Activator.CreateInstance(objGrid.TableStyles.GetType().BaseType.GetGenericArguments()(0), objGrid))
+        objGrid.TableStyles(0).GridColumnStyles.Add(objColumn)
+        objGrid.ReApplyGridColumnStyles()
     End Sub
 
     ''' <summary>As above, with the alignment named by LANTAVIA.Enums (same values).</summary>

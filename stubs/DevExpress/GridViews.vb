@@ -756,7 +756,7 @@ Namespace DevExpress.XtraGrid.Views.Base
             ' A focused column hidden or taken out of the view gives way to the column of the grid's current cell.
             If _focusedColumn IsNot Nothing AndAlso Not (_focusedColumn.Visible AndAlso _columns.Contains(_focusedColumn)) Then _focusedColumn = Nothing
             MoveGridCurrent()
-            If _focusedColumn Is Nothing AndAlso g.CurrentCell IsNot Nothing Then SetFocusedColumnInternal(ColumnOfGridColumn(g.CurrentCell.ColumnIndex))
+            If _focusedColumn Is Nothing AndAlso _focusedRow >= 0 AndAlso g.CurrentCell IsNot Nothing Then SetFocusedColumnInternal(ColumnOfGridColumn(g.CurrentCell.ColumnIndex))
         End Sub
 
         Private Shared Function HasField(ByVal lst As IList, ByVal sField As String) As Boolean
