@@ -626,17 +626,18 @@ Partial Public Class frmPricing
     End Sub
 
     ''' <summary>
-    ''' Each break runs to the next break's "from" quantity; the last has no end. A blank row is
-    ''' kept at the end for the next break.
+    ''' Each break runs to the next higher break's "from" quantity; the highest has no end. A blank
+    ''' row is kept at the end for the next break. The rows keep their order: the grid may still be
+    ''' committing the edit that called this.
     ''' </summary>
     Private Sub RefreshQtyBreakGrid()
         Dim dtvBreaks As DataView = CType(grdQtyBreak.DataSource, DataView)
         If dtvBreaks Is Nothing Then Exit Sub
-        dtvBreaks.Sort = "QtyFrom"
         Dim lstFrom As New List(Of Decimal)
         For Each drvBreak As DataRowView In dtvBreaks
             If Not IsDBNull(drvBreak(_iColQty)) Then lstFrom.Add(CDec(drvBreak(_iColQty)))
         Next
+        lstFrom.Sort()
         For Each drvBreak As DataRowView In dtvBreaks
             If IsDBNull(drvBreak(_iColQty)) Then Continue For
             Dim iNext As Integer = lstFrom.IndexOf(CDec(drvBreak(_iColQty))) + 1

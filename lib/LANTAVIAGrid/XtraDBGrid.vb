@@ -432,7 +432,8 @@ Public Class XtraDBGrid
                 colGrid.AppearanceCell.TextOptions.HAlignment = HorzOf(CType(CInt(typColumn.Alignment), HorizontalAlignment))
                 If typColumn.Format <> "" Then
                     colGrid.DisplayFormat.FormatType = DevExpress.Utils.FormatType.Custom
-                    colGrid.DisplayFormat.FormatString = typColumn.Format
+                    ' Format names one of the language's formats (such as "DecimalTwo") or is a format string itself.
+                    colGrid.DisplayFormat.FormatString = If(CStr(_chlHandler?.Language?.Formats?(typColumn.Format)), typColumn.Format)
                 End If
             Next
         End If

@@ -14,4 +14,13 @@ Public Class LANTAVIA_DX_Form
         End Set
     End Property
 
+    ''' <summary>
+    ''' The screens' Refresh, which they override to reload their record. It stands beside
+    ''' Control.Refresh, which only repaints: Mono calls that one on every Enabled change (each
+    ''' dialog or message box shown disables and enables the open forms).
+    ''' </summary>
+    Public Overridable Shadows Sub Refresh()
+        MyBase.Refresh()
+    End Sub
+
 End Class

@@ -232,7 +232,8 @@ Public Class LANTAVIA_DX_Textbox_Advanced
     End Function
 
     Private Sub ShowRecord()
-        Me.Text = If(_eMode = DisplayMode.Description, _typLookup.Description, _typLookup.Code)
+        ' In Description mode a record known only by its code shows the code.
+        Me.Text = If(_eMode = DisplayMode.Description AndAlso _typLookup.Description <> "", _typLookup.Description, _typLookup.Code)
         _sLookedUpText = Me.Text
     End Sub
 

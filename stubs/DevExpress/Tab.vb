@@ -13,6 +13,16 @@ Namespace DevExpress.XtraTab
         Public Property BorderStyle As DevExpress.XtraEditors.Controls.BorderStyles
         Public Property Images As Object
 
+        ''' <summary>The size of the tab headings; the designer's (0, 0) leaves them sized to their captions.</summary>
+        Public Shadows Property ItemSize As Size
+            Get
+                Return MyBase.ItemSize
+            End Get
+            Set(value As Size)
+                If Not value.IsEmpty Then MyBase.ItemSize = value
+            End Set
+        End Property
+
         Public Property SelectedTabPage As XtraTabPage
             Get
                 Return TryCast(SelectedTab, XtraTabPage)
