@@ -208,6 +208,8 @@ Namespace DevExpress.XtraGrid
             Finally
                 If cv IsNot Nothing Then cv._syncing -= 1
             End Try
+            ' Mono's CurrencyManager opens an edit of the first row as it binds: no one is editing it yet.
+            If Grid.DataSource IsNot Nothing Then CType(Grid.BindingContext(Grid.DataSource, Grid.DataMember), CurrencyManager).EndCurrentEdit()
             If _mainView IsNot Nothing Then _mainView.OnDataSourceChanged()
         End Sub
 

@@ -184,7 +184,7 @@ Public Class PricingTests
         Dim frmPriority As DBStructure.frmPricingMethodPriority = Open(Of DBStructure.frmPricingMethodPriority)("mnupricingmethodpriority_edit")
         Dim dtvPriority As DataView = Grid(frmPriority, "grdPricingMethodPriority")
         Assert.Equal(2, dtvPriority.Count)
-        dtvPriority(0)("Priority") = 3
+        dtvPriority(0)("Priority") = 4
         Assert.Contains("The priorities must be numbered in sequence, without gaps.", Click(frmPriority, "btnSave"))
         ' Mono's DataView does not re-sort rows changed under the Sort that the refusal left set: a new screen.
         frmPriority.Close()
