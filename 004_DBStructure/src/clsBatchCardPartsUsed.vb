@@ -52,10 +52,10 @@ Public Class clsBatchCardPartsUsed
             With typPart
                 sSQL = GetSQL_Declare(typPart, typConnection)
                 sSQL &= " IF EXISTS (SELECT [ID] FROM [VALLATRO_BatchCardPartsUsed] " & WHERE_SAME_PART & ") " & vbNewLine
-                sSQL &= "    UPDATE [VALLATRO_BatchCardPartsUsed] SET [PickedQty] = [PickedQty] + " & CStr(.PickedQty) & ", [UsedQty] = [UsedQty] + " & CStr(.UsedQty) & ", [UOMID] = " & .UOMID & WHERE_SAME_PART & vbNewLine
+                sSQL &= "    UPDATE [VALLATRO_BatchCardPartsUsed] SET [PickedQty] = [PickedQty] + " & .PickedQty.ToString(Globalization.CultureInfo.InvariantCulture) & ", [UsedQty] = [UsedQty] + " & .UsedQty.ToString(Globalization.CultureInfo.InvariantCulture) & ", [UOMID] = " & .UOMID & WHERE_SAME_PART & vbNewLine
                 sSQL &= " ELSE " & vbNewLine
                 sSQL &= "    INSERT INTO [VALLATRO_BatchCardPartsUsed] ([BatchCardID], [ProductID], [GradeID], [UOMID], [UseByDate], [MfgDate], [UsedQty], [PickedQty], [SerialBatch], [IssueNo], [MixName]) "
-                sSQL &= "    VALUES (@BatchCardID, @ProductID, @GradeID, " & .UOMID & ", @UseByDate, @MfgDate, " & CStr(.UsedQty) & ", " & CStr(.PickedQty) & ", @SerialBatch, @IssueNo, @MixName) " & vbNewLine
+                sSQL &= "    VALUES (@BatchCardID, @ProductID, @GradeID, " & .UOMID & ", @UseByDate, @MfgDate, " & .UsedQty.ToString(Globalization.CultureInfo.InvariantCulture) & ", " & .PickedQty.ToString(Globalization.CultureInfo.InvariantCulture) & ", @SerialBatch, @IssueNo, @MixName) " & vbNewLine
             End With
         Catch ex As Exception
             sSQL = ""
