@@ -9,7 +9,7 @@ Imports LANTAVIA.Enums
 Public Class clsBatchCardPartsUsed
 
     Private Const WHERE_SAME_PART As String = " WHERE [BatchCardID] = @BatchCardID AND [ProductID] = @ProductID AND [SerialBatch] = @SerialBatch AND [GradeID] = @GradeID " &
-                                              " AND [UseByDate] = @UseByDate AND [MfgDate] = @MfgDate AND [MixName] = @MixName AND [IssueNo] = @IssueNo "
+                                              " AND ISNULL([UseByDate], 0) = ISNULL(@UseByDate, 0) AND ISNULL([MfgDate], 0) = ISNULL(@MfgDate, 0) AND [MixName] = @MixName AND [IssueNo] = @IssueNo "
 
     ''' <summary>
     ''' The parts picked for one batch card: every column of the table.
