@@ -9705,6 +9705,36 @@ CREATE TABLE [VALLATRO_FormulaHistory] (
 GO
 
 
+-- Manufacturing seed: the number series of jobs (the common document number, recorded in
+-- [CommonNumber]), of the production schedule's VINs (the VIN_PREFIX in force gives the prefix and
+-- first number) and run numbers (clsCommonFunctions.GenerateNumber: NumField1 the length, NumField2
+-- the first number, TextField1/TextField2 the table and column, TextField3 the prefix).
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES ('AUTO_NUMBER', 'COMMON_NUMBER', 'Common document number', 4, 1, 'CommonNumber', 'DocNumber', 'J')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES ('AUTO_NUMBER', 'VIN_NUMBER', 'VIN', 6, 1, 'MFG_ProductionSchedule', 'VIN', '')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES ('AUTO_NUMBER', 'MFG_RUN_NUMBER', 'Production run number', 6, 1, 'MFG_ProductionSchedule', 'RunNumber', '')
+-- The messages of the manufacturing classes (Handler.MLMsg_Handler; %V1%, %V2% are the values the call passes).
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmProductionScheduleCreation_1', 'Production line %V1% has no calendar days from %V2%: set up its production year and days first.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmProductionScheduleCreation_2', 'Production line %V1% has no active cycle with variants to schedule.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmProductionScheduleCreation_3', 'Production line %V1% has no default daily stages: set them in its calendar.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmProductionScheduleCreation_4', 'The calendar ran out before every variant of the cycle was scheduled: nothing was scheduled.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmProductionScheduleCreation_5', 'There is no VIN prefix in force on %V1%.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsMFG_PRoductionSchedule_1', 'The calendar ends before a unit can come off line (last day %V1%): add days to the calendar.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsBOM_2', 'The product has other active bills of materials: make one of them the default before this one is made inactive.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsBOM_3', 'Only an active bill of materials can be made the default.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmBOM_9', 'The bill of materials nests too deep or multiplies too far: check it for a loop.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsBatchCard_4', 'Formula %V1% has no work centre: give it one before a batch card is made of it.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsBatchCard_21', 'The plans of this batch card add up to more than its new quantity. Clear its plans?')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsBatchCard_22', 'The plans of this batch card add up to less than its new quantity. Clear its plans?')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsBatchPlanning_1', 'Batch card %V1% of a master batch is already planned. Remove its plans and plan it again?')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsBatchPlanning_2', 'Batch card %V1% is already planned. Remove its plans and plan it again?')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsMFGJob_4', 'This job cannot be changed in its current status.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsMFGJob_5', 'Part of this job is already completed: its allocations cannot be undone.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsMFGJob_8', 'Parts of this job are already picked: its allocations cannot be undone.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsMFGJob_9', 'This job has an open pick job: finish or cancel the pick first.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsMFGJob_14', 'Product %V1% has no default routing: no job was made.')
+GO
+
+
 -- Messaging and integration: e-mail, notifications, imports
 
 -- Report printing: report designs and their images (clsPrintingFormat, clsPrintingFormat_ML,
