@@ -4,7 +4,8 @@ Imports LANTAVIA.Entities
 ''' <summary>
 ''' Manufacturing (job 27) on the stand-in, through the client's connection: a bill of materials
 ''' saved as its tree and read back with its sub-assemblies expanded, a batch card of a formula with
-''' the card of its made ingredient, and a production line's schedule generated from its cycle.
+''' the card of its made ingredient and the cards' plans, a production line's schedule generated from
+''' its cycle, a job with its parts and operations, a formula's costs and a product's lab tests.
 ''' </summary>
 Public Class ManufacturingJobTests
 
@@ -75,7 +76,7 @@ Public Class ManufacturingJobTests
     End Sub
 
     <Fact>
-    Public Sub BatchCard_OfAFormula_MakesTheCardOfItsMadeIngredient_WithScaledLines()
+    Public Sub BatchCard_OfAFormula_MakesTheCardOfItsMadeIngredient_WithScaledLines_AndTheirPlansReadBack()
         With gtypConnection.dbcConnector
             Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description]) VALUES ('UNIT_OF_MEASURE', 'KG', 'Kilogram')"))
             Dim lKG As Long = .Identity
@@ -123,48 +124,170 @@ Public Class ManufacturingJobTests
             Dim sLines As String = "SELECT [ProductID], [StdQuantity] FROM [VALLATRO_BatchCardLine] WHERE [BatchCardID] = @BatchCardID ORDER BY [ID]"
             Assert.Equal({lBase & "=80", lPigment & "=120"}, .GetDataSet(sLines, "Table", New Hashtable From {{"@BatchCardID", typCard.ID}}).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString & "=" & CDec(r(1)).ToString("0.###")))
             Assert.Equal({lResin & "=52.8", lSolvent & "=32"}, .GetDataSet(sLines, "Table", New Hashtable From {{"@BatchCardID", typSub.ID}}).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString & "=" & CDec(r(1)).ToString("0.###")))
+
+            ' The cards planned on the mixer as the planning saves its buffer: the top card in two blocks of the
+            ' day shift (kept as one plan of that day), the sub-card in the night shift, after midnight.
+            Assert.True(.ExecSQL("INSERT INTO [Shift] ([Code], [Name], [StartTime], [EndTime], [RunsOverMidnight]) VALUES ('DAY', 'Day', @Six, @Two, 0), ('NIGHT', 'Night', @Ten, @Six, 1)",
+                                 New Hashtable From {{"@Six", New Date(1900, 1, 1, 6, 0, 0)}, {"@Two", New Date(1900, 1, 1, 14, 0, 0)}, {"@Ten", New Date(1900, 1, 1, 22, 0, 0)}}))
+            Dim lNight As Long = .Identity
+            Dim dtvBuffer As DataView = .GetDataView(DBStructure.clsBatchCardPlan.GetSQL_VALLATRO_BatchCardPlan(gtypConnection, " WHERE [ID] = 0"))
+            For Each oPlan As Object() In {New Object() {typCard.ID, lNight - 1, New Date(2026, 3, 2, 8, 0, 0), 2D, 120D}, New Object() {typCard.ID, lNight - 1, New Date(2026, 3, 2, 11, 0, 0), 1.5D, 80D},
+                                          New Object() {typSub.ID, lNight, New Date(2026, 3, 3, 1, 0, 0), 3D, 80D}}
+                Dim drvPlan As DataRowView = dtvBuffer.AddNew()
+                For Each sColumn As String In {"ID", "BatchPlanHeaderID", "WarehouseID", "TopMostMasterBatchID", "DependencyDepth", "StatusID", "QtyCompleted", "FMWorkCentreID", "FormulaID", "ProductID"}
+                    drvPlan(sColumn) = 0
+                Next
+                drvPlan("BatchCardID") = oPlan(0) : drvPlan("WorkCentreID") = lMixer : drvPlan("ShiftID") = oPlan(1) : drvPlan("UOMID") = lKG
+                drvPlan("BatchDateTime") = oPlan(2) : drvPlan("ShiftStartDate") = CDate(oPlan(2)).Date : drvPlan("DurationHours") = oPlan(3) : drvPlan("Quantity") = oPlan(4)
+                drvPlan.EndEdit()
+            Next
+            Assert.True(DBStructure.clsPlanningCommon.WriteOutBufferCurrentSchedules(dtvBuffer, gtypConnection))
+            Dim fnPlans = Function(lCardID As Long) DBStructure.clsBatchCardPlan.GetVALLATRO_BatchCardPlans(lCardID, gtypConnection).Select(Function(p) p.ShiftStartDate.ToString("d/M HH:mm") & " " & p.Quantity.ToString("0.##") & " " & p.DurationHours.ToString("0.##") & " " & p._FormulaID)
+            Assert.Equal({"2/3 06:00 200 3.5 " & lPaintFormula}, fnPlans(typCard.ID))
+            Assert.Equal({"2/3 22:00 80 3 " & lBaseFormula}, fnPlans(typSub.ID))
         End With
     End Sub
 
-    <Fact>
-    Public Sub ProductionSchedule_FillsTheLinesDaysWithTheCycle_AndSkipsUnavailableDays()
-        Dim dteStart As Date = New Date(2026, 3, 2)
+    ''' <summary>
+    ''' A production line as its screens leave it, with the first stage and the VIN prefix: its year
+    ''' from the first of January, iDays days from dteStart (two a day, the third unavailable), two
+    ''' stages on the line, and a cycle of three vans and a ute. Gives the IDs of line, stage, van, ute.
+    ''' </summary>
+    Private Shared Function AddProductionLine(ByVal dteStart As Date, ByVal iDays As Integer) As Long()
         With gtypConnection.dbcConnector
-            ' The parameters the production screens keep: the line, the first stage, the VIN series and the run numbers.
             Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description]) VALUES ('MFG_PRODUCTION_LINE', 'LINE1', 'Line 1')"))
             Dim lLine As Long = .Identity
             Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description], [FlagField1]) VALUES ('MFG_PRODUCTION_STAGE', 'ONLINE', 'On line', 1)"))
             Dim lStage As Long = .Identity
             Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [DateField1]) VALUES ('VIN_PREFIX', 'VIN', 'VIN prefix', 100, 0, @From)", New Hashtable From {{"@From", dteStart.AddYears(-1)}}))
-            Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2]) VALUES ('AUTO_NUMBER', 'VIN_NUMBER', 'VIN', 6, 1, 'MFG_ProductionSchedule', 'VIN')"))
-            Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2]) VALUES ('AUTO_NUMBER', 'MFG_RUN_NUMBER', 'Run number', 6, 1, 'MFG_ProductionSchedule', 'RunNumber')"))
             Dim lVan As Long = AddProduct("VAN", True)
             Dim lUte As Long = AddProduct("UTE", True)
 
-            ' The line's year and days: two a day, two stages on the line, the third day unavailable.
             Assert.True(.ExecSQL("INSERT INTO [MFG_ProductionLineYear] ([ProductionLineID], [Name], [StartDate], [EndDate]) VALUES (@Line, '2026', @Start, @End)", New Hashtable From {{"@Line", lLine}, {"@Start", New Date(2026, 1, 1)}, {"@End", New Date(2026, 12, 31)}}))
             Dim lYear As Long = .Identity
             Assert.True(.ExecSQL("INSERT INTO [MFG_ProductionLineCalendar] ([ProductionLineYearID], [PeriodStartDate], [PeriodEndDate], [DefaultDailyQty], [DefaultDailyStages]) VALUES (@Year, @Start, @End, 2, 2)", New Hashtable From {{"@Year", lYear}, {"@Start", New Date(2026, 1, 1)}, {"@End", New Date(2026, 12, 31)}}))
-            For iDay As Integer = 0 To 4
+            For iDay As Integer = 0 To iDays - 1
                 Assert.True(.ExecSQL("INSERT INTO [MFG_ProductionLineDay] ([ProductionLineYearID], [DayDate], [UnAvailableStatusID], [DefaultDailyQty]) VALUES (@Year, @Day, @Unavailable, @Qty)",
                                      New Hashtable From {{"@Year", lYear}, {"@Day", dteStart.AddDays(iDay)}, {"@Unavailable", If(iDay = 2, 1, 0)}, {"@Qty", If(iDay = 2, 0, 2)}}))
             Next
 
-            ' The cycle: three vans, then a ute.
             Assert.True(.ExecSQL("INSERT INTO [MFG_ProductionLineCycle] ([ProductLineID]) VALUES (@Line)", New Hashtable From {{"@Line", lLine}}))
             Assert.True(.ExecSQL("INSERT INTO [MFG_ProductionLineCycleLines] ([ProductLineCycleID], [ProductionLineID], [Position], [Qty]) VALUES (@Cycle, @Line, 1, 4)", New Hashtable From {{"@Cycle", .Identity}, {"@Line", lLine}}))
             Dim lCycleLine As Long = .Identity
             Assert.True(.ExecSQL("INSERT INTO [MFG_ProductionLineCycleVariant] ([ProductLineCycleLineID], [ProductID], [Position], [Qty]) VALUES (@CycleLine, @Van, 1, 3), (@CycleLine, @Ute, 2, 1)", New Hashtable From {{"@CycleLine", lCycleLine}, {"@Van", lVan}, {"@Ute", lUte}}))
-
-            Assert.True(New DBStructure.clsMFG_ProductionSchedule().Generate_ProductionSchedule(gtypConnection, lLine, dteStart))
-
-            Dim dtsSchedule As DataSet = .GetDataSet("SELECT [ProductID], [OnLineDate], [OnLineSequence], [OffLineDate], [StatusID], [RunNumber], [VIN] FROM [MFG_ProductionSchedule] ORDER BY [ID]")
-            Assert.Equal({lVan & " 2/3 1 3/3", lVan & " 2/3 2 3/3", lVan & " 3/3 1 5/3", lUte & " 3/3 2 5/3"},
-                         dtsSchedule.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r("ProductID").ToString & " " & CDate(r("OnLineDate")).ToString("d/M") & " " & r("OnLineSequence").ToString & " " & CDate(r("OffLineDate")).ToString("d/M")))
-            Assert.Equal({lStage}, dtsSchedule.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) CLng(r("StatusID"))).Distinct)
-            Assert.Equal(1, dtsSchedule.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r("RunNumber").ToString).Distinct.Count)
-            Assert.Equal({"VIN000100", "VIN000101", "VIN000102", "VIN000103"}, dtsSchedule.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r("VIN").ToString))
+            Return {lLine, lStage, lVan, lUte}
         End With
+    End Function
+
+    <Fact>
+    Public Sub ProductionSchedule_FillsTheLinesDaysWithTheCycle_AndSkipsUnavailableDays()
+        Dim lIDs() As Long = AddProductionLine(New Date(2026, 3, 2), 5)
+        Assert.True(New DBStructure.clsMFG_ProductionSchedule().Generate_ProductionSchedule(gtypConnection, lIDs(0), New Date(2026, 3, 2)))
+
+        Dim dtsSchedule As DataSet = gtypConnection.dbcConnector.GetDataSet("SELECT [ProductID], [OnLineDate], [OnLineSequence], [OffLineDate], [StatusID], [RunNumber], [VIN] FROM [MFG_ProductionSchedule] ORDER BY [ID]")
+        Assert.Equal({lIDs(2) & " 2/3 1 3/3", lIDs(2) & " 2/3 2 3/3", lIDs(2) & " 3/3 1 5/3", lIDs(3) & " 3/3 2 5/3"},
+                     dtsSchedule.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r("ProductID").ToString & " " & CDate(r("OnLineDate")).ToString("d/M") & " " & r("OnLineSequence").ToString & " " & CDate(r("OffLineDate")).ToString("d/M")))
+        Assert.Equal({lIDs(1)}, dtsSchedule.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) CLng(r("StatusID"))).Distinct)
+        Assert.Equal(1, dtsSchedule.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r("RunNumber").ToString).Distinct.Count)
+        Assert.Equal({"VIN000100", "VIN000101", "VIN000102", "VIN000103"}, dtsSchedule.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r("VIN").ToString))
+    End Sub
+
+    <Fact>
+    Public Sub ProductionSchedule_RunAgainFromTheSameStart_BooksOnlyTheDaysCapacityLeft()
+        Dim lIDs() As Long = AddProductionLine(New Date(2026, 3, 2), 10)
+        gchlHandler.GetMessageHistory()
+        Assert.True(New DBStructure.clsMFG_ProductionSchedule().Generate_ProductionSchedule(gtypConnection, lIDs(0), New Date(2026, 3, 2)))
+        Assert.True(New DBStructure.clsMFG_ProductionSchedule().Generate_ProductionSchedule(gtypConnection, lIDs(0), New Date(2026, 3, 2)))
+        Assert.Equal("", gchlHandler.GetMessageHistory())
+        ' Each day's units already scheduled are counted, so the second cycle takes the next days with room.
+        Dim dtsDays As DataSet = gtypConnection.dbcConnector.GetDataSet("SELECT [OnLineDate], [OnLineSequence] FROM [MFG_ProductionSchedule] ORDER BY [ID]")
+        Assert.Equal({"2/3 1", "2/3 2", "3/3 1", "3/3 2", "5/3 1", "5/3 2", "6/3 1", "6/3 2"}, dtsDays.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) CDate(r(0)).ToString("d/M") & " " & r(1).ToString))
+    End Sub
+
+    <Fact>
+    Public Sub ProductionSchedule_OfALineWithNoCalendar_IsRefusedWithTheMessagesText()
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description]) VALUES ('MFG_PRODUCTION_LINE', 'LINE2', 'Line 2')"))
+        Dim lLine As Long = gtypConnection.dbcConnector.Identity
+        gchlHandler.GetMessageHistory()
+        Assert.False(New DBStructure.clsMFG_ProductionSchedule().Generate_ProductionSchedule(gtypConnection, lLine, New Date(2026, 3, 2)))
+        Assert.Equal("Production line LINE2 has no calendar days from 02/03/26: set up its production year and days first.", gchlHandler.GetMessageHistory().Trim)
+    End Sub
+
+    <Fact>
+    Public Sub Job_OfABillOfMaterials_IsNumberedAndSavesItsPartsAndOperations()
+        With gtypConnection.dbcConnector
+            Assert.True(.ExecSQL("INSERT INTO [MFG_WorkCentre] ([Code], [Description]) VALUES ('WELD', 'Welding')"))
+            Dim lWeld As Long = .Identity
+            Dim lFrame As Long = AddProduct("FRAME", True)
+            Dim lLeg As Long = AddProduct("LEG", False)
+            Dim typBOM As New cls_MFG_BOM With {.Name = "FRAME", .ProductID = lFrame, .DefaultEntry = 1, .Processes = {NewProcess(1, 0, lFrame, 1), NewProcess(2, 1, lLeg, 4)}}
+            Assert.True(DBStructure.clsBOM.InsertMFG_BOM(typBOM, gtypConnection))
+            Dim typParts() As cls_MFG_BOMProcess = DBStructure.clsBOM.GetMFG_BOM(" WHERE [ID] = " & typBOM.ID, False, gtypConnection).Processes
+
+            ' The job screen's job: the BOM's parts, a cut of the legs and a weld of the frame.
+            Dim typJob As New cls_MFG_Job With {.JobNumber = "", .ProductID = lFrame, .BOMID = typBOM.ID, .Quantity = 3, .OutstandingQuantity = 3, .ScheduledStartDate = Today, .Processes = typParts,
+                .OperationLines = {New cls_MFG_JobOperation With {.OperationNo = 10, .WorkCentreID = lWeld, .OperationDesc = "Cut", .BOMNodeID = typParts(1).ID, .ProductID = lLeg, .Quantity = 12, .SetupHours = 0.5},
+                                   New cls_MFG_JobOperation With {.OperationNo = 20, .WorkCentreID = lWeld, .OperationDesc = "Weld", .BOMNodeID = typParts(0).ID, .ProductID = lFrame, .Quantity = 3, .FabricationHours = 1.5}},
+                .CompletionLines = {}, .ScrapLines = {}, .VarianceLines = {}, .ExternalMovementLines = {}}
+            Dim objJobs As New DBStructure.clsMFGJob(gtypConnection)
+            Assert.True(objJobs.InsertMFG_Job(typJob, True, gtypConnection), gchlHandler.GetMessageHistory())
+
+            Dim typRead As cls_MFG_Job = objJobs.GetMFG_Job(typJob.ID)
+            Assert.Equal({"J0001", typJob.ID.ToString, typJob.ID.ToString}, {typRead.JobNumber, typRead.ParentJobID.ToString, typRead.TopMostJobID.ToString})
+            Assert.Equal({lFrame, lLeg}, typRead.Processes.Select(Function(p) p.ProductID))
+            ' The operations hang on the job's own copies of the parts.
+            Dim dtvOperations As DataView = New DBStructure.clsMFGJobOperation(gtypConnection).GetMFGJobOperationLines(typJob.ID)
+            Assert.Equal({"10 Cut WELD " & typRead.Processes(1).ID, "20 Weld WELD " & typRead.Processes(0).ID},
+                         dtvOperations.Cast(Of DataRowView).Select(Function(r) CInt(r("OperationNo")) & " " & r("OperationDesc").ToString & " " & r("WorkCentreCode").ToString & " " & r("BOMNodeID").ToString))
+        End With
+    End Sub
+
+    <Fact>
+    Public Sub FormulaCosts_AreSavedWithTheFormula_AndReadBackWithTheirCodes()
+        With gtypConnection.dbcConnector
+            Assert.True(.ExecSQL("INSERT INTO [VALLATRO_Formula] ([Code], [Description], [BaseQty]) VALUES ('PAINT', 'Paint', 100)"))
+            Dim lFormula As Long = .Identity
+            Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description], [FlagField1]) VALUES ('FORMULA_COST', 'LABOUR', 'Labour', 0), ('FORMULA_COST', 'FREIGHT', 'Freight', 1)"))
+            Dim lFreight As Long = .Identity
+            Dim typFormula As cls_VALLATRO_Formula = DBStructure.clsFormula.GetVALLATRO_Formula(lFormula, gtypConnection, False, False)
+            typFormula.FormulaCosts.Add(New cls_VALLATRO_FormulaCost With {.CostID = lFreight - 1, .CostValue = 12.5})
+            typFormula.FormulaCosts.Add(New cls_VALLATRO_FormulaCost With {.CostID = lFreight, .CostValue = 3.25})
+            Assert.True(.BeginTransaction())
+            Assert.True(DBStructure.clsFormulaCost.SaveFormulaCosts(typFormula, gtypConnection))
+            Assert.True(.CommitTransaction())
+
+            Dim dtvCosts As DataView = DBStructure.clsFormulaCost.GetFormulaCosts(lFormula, gtypConnection)
+            Assert.Equal({"LABOUR 12.5 0", "FREIGHT 3.25 1"}, dtvCosts.Cast(Of DataRowView).Select(Function(r) r("CostCode").ToString & " " & CDbl(r("CostValue")).ToString(Globalization.CultureInfo.InvariantCulture) & " " & r("IsFreight").ToString))
+            Assert.Equal({12.5, 3.25}, DBStructure.clsFormula.GetVALLATRO_Formula(lFormula, gtypConnection, False, True).FormulaCosts.Select(Function(c) c.CostValue))
+        End With
+    End Sub
+
+    <Fact>
+    Public Sub LabTests_OfAProduct_AreLinkedAndListed()
+        With gtypConnection.dbcConnector
+            Dim lPaint As Long = AddProduct("PAINT", True)
+            Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description]) VALUES ('LAB_TEST', 'VISC', 'Viscosity'), ('LAB_TEST', 'PH', 'Acidity')"))
+            Dim lPH As Long = .Identity
+            Assert.True(DBStructure.clsQA_ProductLabTest.InsertQA_ProductLabTest(New cls_QA_ProductLabTest With {.ProductID = lPaint, .LabTestID = lPH}, gtypConnection))
+            Assert.True(DBStructure.clsQA_ProductLabTest.InsertQA_ProductLabTest(New cls_QA_ProductLabTest With {.ProductID = AddProduct("OTHER", False), .LabTestID = lPH - 1}, gtypConnection))
+            Assert.Equal({"PH"}, DBStructure.clsQA_ProductLabTest.GetProductLabTestDetail(lPaint, gtypConnection).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r("Code").ToString))
+        End With
+    End Sub
+
+    <Fact>
+    Public Sub PartsUsed_OfABatchCard_AddUpTheirDecimals_UnderACommaDecimalCulture()
+        Dim culSaved As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            For Each decQty As Decimal In {2.5D, 1.25D}
+                Dim typPart As New cls_VALLATRO_BatchCardPartsUsed With {.BatchCardID = 7, .ProductID = 3, .PickedQty = decQty, .UsedQty = decQty / 5}
+                Assert.True(gtypConnection.dbcConnector.ExecSQL(DBStructure.clsBatchCardPartsUsed.GetSQL_SaveBatchCardPartsUsed(typPart, gtypConnection)))
+            Next
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culSaved
+        End Try
+        Dim drwPart As DataRow = gtypConnection.dbcConnector.GetDataSet("SELECT [PickedQty], [UsedQty] FROM [VALLATRO_BatchCardPartsUsed]").Tables(0).Rows.Cast(Of DataRow).Single
+        Assert.Equal({3.75D, 0.75D}, {CDec(drwPart(0)), CDec(drwPart(1))})
     End Sub
 
 End Class
