@@ -872,7 +872,7 @@ Partial Public Class clsMFGJob
         If dtDate.DayOfWeek = DayOfWeek.Saturday OrElse dtDate.DayOfWeek = DayOfWeek.Sunday Then Return False
         Dim sdDates = clsUnavailableDates.Get_AllUnavailableDates(_typConnection, " WHERE [Active] = 1 AND [TypeID] = " & CInt(clsUnavailableDates.eUnavailableDateTypes.Unavailable) &
                                                                  " AND DATEADD(dd, 0, DATEDIFF(dd, 0, [DateDayUnavail])) = @DateDayUnavail", New Hashtable From {{"@DateDayUnavail", If(dtDate.Year > 1900, CObj(dtDate.Date), DBNull.Value)}})
-        Return Not clsUnavailableDates.IsDayUnavailable(dtDate, lWarehouseID, lWorkCentreID, Nothing, sdDates, _typConnection)
+        Return clsUnavailableDates.IsDayUnavailable(dtDate, lWarehouseID, lWorkCentreID, Nothing, sdDates, _typConnection)
     End Function
 
     ''' <summary>

@@ -46,18 +46,19 @@ Public Class clsUnavailableDates
     End Function
 
     ''' <summary>
-    ''' True when the buffer (from Get_AllUnavailableDates) holds the day for the warehouse or for all
-    ''' warehouses; lUnavailableDateID then gets the reason of that entry.
+    ''' False when the buffer (from Get_AllUnavailableDates) holds the day for the warehouse or for all
+    ''' warehouses (lUnavailableDateID then gets the reason of that entry), True when the day may be
+    ''' planned: the batch planning takes a shift on a day only when this answers True.
     ''' </summary>
     Public Shared Function IsDayUnavailable(ByVal dtDate As Date, ByVal lWarehouseID As Long, ByVal lWorkCentreID As Long, ByVal typShift As cls_Shift,
                                             ByVal sdBuffer As SortedDictionary(Of DateTime, List(Of cls_UnavailableDates)), ByVal typConnection As IConnectionVars,
                                             Optional ByRef lUnavailableDateID As Long = 0) As Boolean
         lUnavailableDateID = 0
-        If sdBuffer Is Nothing OrElse Not sdBuffer.ContainsKey(dtDate.Date) Then Return False
+        If sdBuffer Is Nothing OrElse Not sdBuffer.ContainsKey(dtDate.Date) Then Return True
         Dim typDate As cls_UnavailableDates = sdBuffer(dtDate.Date).FirstOrDefault(Function(x) x.WarehouseID = 0 OrElse x.WarehouseID = lWarehouseID)
-        If typDate Is Nothing Then Return False
+        If typDate Is Nothing Then Return True
         lUnavailableDateID = typDate.UnavailReasonID
-        Return True
+        Return False
     End Function
 
     ''' <summary>
