@@ -7,7 +7,7 @@ namespace LANTAVIA.Entities
     /// <summary>
     /// Entity for shift.
     /// </summary>
-    public class cls_Shift : ICloneable
+    public class cls_Shift : ICloneable, IComparable<cls_Shift>
     {
         public long ID { get; set; }
         public int AutoScheduleMinutes { get; set; }
@@ -26,6 +26,14 @@ namespace LANTAVIA.Entities
         public object Clone()
         {
             return MemberwiseClone();
+        }
+
+        /// <summary>
+        /// Shifts order by their start: the batch planning sorts the shifts it found by it.
+        /// </summary>
+        public int CompareTo(cls_Shift other)
+        {
+            return other == null ? 1 : StartTime.CompareTo(other.StartTime);
         }
     }
 }
