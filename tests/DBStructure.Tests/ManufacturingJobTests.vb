@@ -4,8 +4,9 @@ Imports LANTAVIA.Entities
 ''' <summary>
 ''' Manufacturing (job 27) on the stand-in, through the client's connection: a bill of materials
 ''' saved as its tree and read back with its sub-assemblies expanded, a batch card of a formula with
-''' the card of its made ingredient and the cards' plans, a production line's schedule generated from
-''' its cycle, a job with its parts and operations, a formula's costs and a product's lab tests.
+''' the card of its made ingredient, batch cards planned in their work centre's shifts, a production
+''' line's schedule generated from its cycle, a job with its parts and operations, a formula's costs
+''' and a product's lab tests.
 ''' </summary>
 Public Class ManufacturingJobTests
 
@@ -76,7 +77,7 @@ Public Class ManufacturingJobTests
     End Sub
 
     <Fact>
-    Public Sub BatchCard_OfAFormula_MakesTheCardOfItsMadeIngredient_WithScaledLines_AndTheirPlansReadBack()
+    Public Sub BatchCard_OfAFormula_MakesTheCardOfItsMadeIngredient_WithScaledLines()
         With gtypConnection.dbcConnector
             Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description]) VALUES ('UNIT_OF_MEASURE', 'KG', 'Kilogram')"))
             Dim lKG As Long = .Identity
@@ -124,27 +125,44 @@ Public Class ManufacturingJobTests
             Dim sLines As String = "SELECT [ProductID], [StdQuantity] FROM [VALLATRO_BatchCardLine] WHERE [BatchCardID] = @BatchCardID ORDER BY [ID]"
             Assert.Equal({lBase & "=80", lPigment & "=120"}, .GetDataSet(sLines, "Table", New Hashtable From {{"@BatchCardID", typCard.ID}}).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString & "=" & CDec(r(1)).ToString("0.###")))
             Assert.Equal({lResin & "=52.8", lSolvent & "=32"}, .GetDataSet(sLines, "Table", New Hashtable From {{"@BatchCardID", typSub.ID}}).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString & "=" & CDec(r(1)).ToString("0.###")))
+        End With
+    End Sub
 
-            ' The cards planned on the mixer as the planning saves its buffer: the top card in two blocks of the
-            ' day shift (kept as one plan of that day), the sub-card in the night shift, after midnight.
-            Assert.True(.ExecSQL("INSERT INTO [Shift] ([Code], [Name], [StartTime], [EndTime], [RunsOverMidnight]) VALUES ('DAY', 'Day', @Six, @Two, 0), ('NIGHT', 'Night', @Ten, @Six, 1)",
-                                 New Hashtable From {{"@Six", New Date(1900, 1, 1, 6, 0, 0)}, {"@Two", New Date(1900, 1, 1, 14, 0, 0)}, {"@Ten", New Date(1900, 1, 1, 22, 0, 0)}}))
-            Dim lNight As Long = .Identity
-            Dim dtvBuffer As DataView = .GetDataView(DBStructure.clsBatchCardPlan.GetSQL_VALLATRO_BatchCardPlan(gtypConnection, " WHERE [ID] = 0"))
-            For Each oPlan As Object() In {New Object() {typCard.ID, lNight - 1, New Date(2026, 3, 2, 8, 0, 0), 2D, 120D}, New Object() {typCard.ID, lNight - 1, New Date(2026, 3, 2, 11, 0, 0), 1.5D, 80D},
-                                          New Object() {typSub.ID, lNight, New Date(2026, 3, 3, 1, 0, 0), 3D, 80D}}
-                Dim drvPlan As DataRowView = dtvBuffer.AddNew()
-                For Each sColumn As String In {"ID", "BatchPlanHeaderID", "WarehouseID", "TopMostMasterBatchID", "DependencyDepth", "StatusID", "QtyCompleted", "FMWorkCentreID", "FormulaID", "ProductID"}
-                    drvPlan(sColumn) = 0
-                Next
-                drvPlan("BatchCardID") = oPlan(0) : drvPlan("WorkCentreID") = lMixer : drvPlan("ShiftID") = oPlan(1) : drvPlan("UOMID") = lKG
-                drvPlan("BatchDateTime") = oPlan(2) : drvPlan("ShiftStartDate") = CDate(oPlan(2)).Date : drvPlan("DurationHours") = oPlan(3) : drvPlan("Quantity") = oPlan(4)
-                drvPlan.EndEdit()
+    <Fact>
+    Public Sub BatchPlanning_PlacesTheCardsInTheWorkCentresPreferredShift_OneAfterTheOther()
+        With gtypConnection.dbcConnector
+            ' Paint is mixed at 50 kg an hour on the mixer, whose preferred shift is the day shift (06:00 to 14:00, Monday to Friday).
+            Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description]) VALUES ('UNIT_OF_MEASURE', 'KG', 'Kilogram')"))
+            Dim lKG As Long = .Identity
+            Dim lPaint As Long = AddProduct("PAINT", True)
+            Assert.True(.ExecSQL("INSERT INTO [MFG_WorkCentre] ([Code], [Description]) VALUES ('MIX', 'Mixer')"))
+            Dim lMixer As Long = .Identity
+            Assert.True(.ExecSQL("INSERT INTO [Shift] ([Code], [Name], [StartTime], [EndTime], [OverallHours], [Monday], [Tuesday], [Wednesday], [Thursday], [Friday]) VALUES ('DAY', 'Day', @Six, @Two, 8, 1, 1, 1, 1, 1)",
+                                 New Hashtable From {{"@Six", New Date(1900, 1, 1, 6, 0, 0)}, {"@Two", New Date(1900, 1, 1, 14, 0, 0)}}))
+            Assert.True(.ExecSQL("INSERT INTO [MFG_WorkCentreShift] ([WorkCentreID], [ShiftID], [Preference]) VALUES (@WorkCentreID, @ShiftID, 1)", New Hashtable From {{"@WorkCentreID", lMixer}, {"@ShiftID", .Identity}}))
+            Assert.True(.ExecSQL("INSERT INTO [VALLATRO_Formula] ([Code], [Description], [BaseQty], [UOMID]) VALUES ('PAINT', 'Paint', 100, @UOMID)", New Hashtable From {{"@UOMID", lKG}}))
+            Dim lFormula As Long = .Identity
+            Assert.True(.ExecSQL("INSERT INTO [VALLATRO_FMWorkCentre] ([FormulaID], [WorkCentreID], [CapacityUOMID], [IsDefault]) VALUES (@FormulaID, @WorkCentreID, @UOMID, 1)", New Hashtable From {{"@FormulaID", lFormula}, {"@WorkCentreID", lMixer}, {"@UOMID", lKG}}))
+            Dim lFMWorkCentre As Long = .Identity
+            Assert.True(.ExecSQL("INSERT INTO [VALLATRO_Procedure] ([FormulaID], [DefaultEntry], [IssueNo], [WarehouseID]) VALUES (@FormulaID, 1, 1, 5)", New Hashtable From {{"@FormulaID", lFormula}}))
+            Dim lProcedure As Long = .Identity
+            Assert.True(.ExecSQL("INSERT INTO [VALLATRO_ProcedureFinProduct] ([ProcedureID], [ProductID], [UnitsPerHour]) VALUES (@ProcedureID, @ProductID, 50)", New Hashtable From {{"@ProcedureID", lProcedure}, {"@ProductID", lPaint}}))
+
+            ' Two cards, of 200 and 300 kg, each planned from Monday morning as the planning screen plans one.
+            Dim lCards As New List(Of Long)
+            For Each decQty As Decimal In {200D, 300D}
+                Dim typCard As New cls_VALLATRO_BatchCard With {.BatchNumber = "B" & decQty, .FormulaID = lFormula, .ProductID = lPaint, .Quantity = decQty, .FormulaQty = decQty, .UOMID = lKG,
+                                                                .WarehouseID = 5, .ScheduledDate = New Date(2026, 3, 2), .ProcedureID = lProcedure, .FMWorkCentreID = lFMWorkCentre, .BatchLines = {}}
+                Assert.True(DBStructure.clsBatchCard.InsertVALLATRO_BatchCard(typCard, Nothing, gtypConnection, False, False, bMakeThisTheTop:=True))
+                Dim objPlanning As New DBStructure.clsBatchPlanning(eBatchSchedulingContents.BatchSchedule, eBatchSchedulingType.PlanOverManyDaysLeaveCurrent, gtypConnection) With {.BatchCardID = typCard.ID, .DatePossibleStart = New Date(2026, 3, 2, 6, 0, 0)}
+                Assert.True(objPlanning.FindBatchSchedule(gtypConnection), String.Join("", objPlanning.ErrorsEncountered.ToArray))
+                lCards.Add(typCard.ID)
             Next
-            Assert.True(DBStructure.clsPlanningCommon.WriteOutBufferCurrentSchedules(dtvBuffer, gtypConnection))
-            Dim fnPlans = Function(lCardID As Long) DBStructure.clsBatchCardPlan.GetVALLATRO_BatchCardPlans(lCardID, gtypConnection).Select(Function(p) p.ShiftStartDate.ToString("d/M HH:mm") & " " & p.Quantity.ToString("0.##") & " " & p.DurationHours.ToString("0.##") & " " & p._FormulaID)
-            Assert.Equal({"2/3 06:00 200 3.5 " & lPaintFormula}, fnPlans(typCard.ID))
-            Assert.Equal({"2/3 22:00 80 3 " & lBaseFormula}, fnPlans(typSub.ID))
+
+            ' The first takes four hours of Monday's shift; the second the four hours left and two of Tuesday's.
+            Dim fnPlans = Function(lCardID As Long) DBStructure.clsBatchCardPlan.GetVALLATRO_BatchCardPlans(lCardID, gtypConnection).Select(Function(p) p.BatchDateTime.ToString("d/M HH:mm") & " " & p.ShiftStartDate.ToString("d/M HH:mm") & " " & p.DurationHours.ToString("0.##") & " " & p.Quantity.ToString("0.##"))
+            Assert.Equal({"2/3 06:00 2/3 06:00 4 200"}, fnPlans(lCards(0)))
+            Assert.Equal({"2/3 10:00 2/3 06:00 4 200", "3/3 06:00 3/3 06:00 2 100"}, fnPlans(lCards(1)))
         End With
     End Sub
 
