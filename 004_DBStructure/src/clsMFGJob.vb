@@ -976,6 +976,7 @@ Partial Public Class clsMFGJob
                         Next
                     End If
                     .Processes = lstProcesses.ToArray
+                    .OperationLines = {}
                     .Quantity = typProcess.Quantity * typMFG_Job.Quantity
                     .OriginalQuantity = .Quantity
                     .OutstandingQuantity = .Quantity
