@@ -9937,10 +9937,11 @@ GO
 
 
 -- Manufacturing seed: the number series of jobs (the common document number, recorded in
--- [CommonNumber]), of the production schedule's VINs (the VIN_PREFIX in force gives the prefix and
+-- [CommonNumber]) and sub-jobs, of the production schedule's VINs (the VIN_PREFIX in force gives the prefix and
 -- first number) and run numbers (clsCommonFunctions.GenerateNumber: NumField1 the length, NumField2
 -- the first number, TextField1/TextField2 the table and column, TextField3 the prefix).
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES ('AUTO_NUMBER', 'COMMON_NUMBER', 'Common document number', 4, 1, 'CommonNumber', 'DocNumber', 'J')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES ('AUTO_NUMBER', 'MFG_JOB_SUB', 'Sub-job number (after the parent job''s number and level)', 2, 1, 'MFG_Job', 'JobNumber', '')
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES ('AUTO_NUMBER', 'VIN_NUMBER', 'VIN', 6, 1, 'MFG_ProductionSchedule', 'VIN', '')
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES ('AUTO_NUMBER', 'MFG_RUN_NUMBER', 'Production run number', 6, 1, 'MFG_ProductionSchedule', 'RunNumber', '')
 -- The messages of the manufacturing classes (Handler.MLMsg_Handler; %V1%, %V2% are the values the call passes).
