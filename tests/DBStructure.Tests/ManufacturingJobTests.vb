@@ -232,31 +232,43 @@ Public Class ManufacturingJobTests
     End Sub
 
     <Fact>
-    Public Sub Job_OfABillOfMaterials_IsNumberedAndSavesItsPartsAndOperations()
+    Public Sub Job_OfABillOfMaterials_SavesItsPartsAndOperations_WithAJobForItsMadeSubAssembly()
         With gtypConnection.dbcConnector
-            Assert.True(.ExecSQL("INSERT INTO [MFG_WorkCentre] ([Code], [Description]) VALUES ('WELD', 'Welding')"))
-            Dim lWeld As Long = .Identity
+            Assert.True(.ExecSQL("INSERT INTO [MFG_WorkCentre] ([Code], [Description]) VALUES ('ASSY', 'Assembly')"))
+            Dim lAssembly As Long = .Identity
+            Dim lChair As Long = AddProduct("CHAIR", True)
             Dim lFrame As Long = AddProduct("FRAME", True)
             Dim lLeg As Long = AddProduct("LEG", False)
-            Dim typBOM As New cls_MFG_BOM With {.Name = "FRAME", .ProductID = lFrame, .DefaultEntry = 1, .Processes = {NewProcess(1, 0, lFrame, 1), NewProcess(2, 1, lLeg, 4)}}
-            Assert.True(DBStructure.clsBOM.InsertMFG_BOM(typBOM, gtypConnection))
-            Dim typParts() As cls_MFG_BOMProcess = DBStructure.clsBOM.GetMFG_BOM(" WHERE [ID] = " & typBOM.ID, False, gtypConnection).Processes
+            Dim lSeat As Long = AddProduct("SEAT", False)
+            Dim typFrame As New cls_MFG_BOM With {.Name = "FRAME", .ProductID = lFrame, .DefaultEntry = 1, .Processes = {NewProcess(1, 0, lFrame, 1), NewProcess(2, 1, lLeg, 4)}}
+            Assert.True(DBStructure.clsBOM.InsertMFG_BOM(typFrame, gtypConnection))
+            Dim typChair As New cls_MFG_BOM With {.Name = "CHAIR", .ProductID = lChair, .DefaultEntry = 1, .Processes = {NewProcess(1, 0, lChair, 1), NewProcess(2, 1, lFrame, 2, typFrame.ID), NewProcess(3, 1, lSeat, 1)}}
+            Assert.True(DBStructure.clsBOM.InsertMFG_BOM(typChair, gtypConnection))
+            Dim typBOM As cls_MFG_BOM = DBStructure.clsBOM.GetMFG_BOM(" WHERE [ID] = " & typChair.ID, False, gtypConnection)
 
-            ' The job screen's job: the BOM's parts, a cut of the legs and a weld of the frame.
-            Dim typJob As New cls_MFG_Job With {.JobNumber = "", .ProductID = lFrame, .BOMID = typBOM.ID, .Quantity = 3, .OutstandingQuantity = 3, .ScheduledStartDate = Today, .Processes = typParts,
-                .OperationLines = {New cls_MFG_JobOperation With {.OperationNo = 10, .WorkCentreID = lWeld, .OperationDesc = "Cut", .BOMNodeID = typParts(1).ID, .ProductID = lLeg, .Quantity = 12, .SetupHours = 0.5},
-                                   New cls_MFG_JobOperation With {.OperationNo = 20, .WorkCentreID = lWeld, .OperationDesc = "Weld", .BOMNodeID = typParts(0).ID, .ProductID = lFrame, .Quantity = 3, .FabricationHours = 1.5}},
+            ' The job screen's job for three chairs: the BOM's parts, the seat fitted and the chair checked; its frames made by a job of their own.
+            Dim typParts() As cls_MFG_BOMProcess = typBOM.Processes
+            Dim typJob As New cls_MFG_Job With {.JobNumber = "", .ProductID = lChair, .BOMID = typChair.ID, .BOMDetails = typBOM, .Processes = typParts, .Quantity = 3, .OutstandingQuantity = 3,
+                .ScheduledStartDate = Today, .WarehouseID = 5, .FGWarehouseID = 5, .StatusID = DBStructure.clsParamVar.GetID(gtypConnection, "MFG_JOB_STATUS", eMFGJobStatus.Entered), ._CreateSubJob = True,
+                .OperationLines = {New cls_MFG_JobOperation With {.OperationNo = 10, .WorkCentreID = lAssembly, .OperationDesc = "Fit seat", .BOMNodeID = typParts.Single(Function(p) p.ProductID = lSeat).ID, .ProductID = lSeat, .Quantity = 3, .SetupHours = 0.5},
+                                   New cls_MFG_JobOperation With {.OperationNo = 20, .WorkCentreID = lAssembly, .OperationDesc = "Check", .BOMNodeID = typParts(0).ID, .ProductID = lChair, .Quantity = 3, .FabricationHours = 1.5}},
                 .CompletionLines = {}, .ScrapLines = {}, .VarianceLines = {}, .ExternalMovementLines = {}}
             Dim objJobs As New DBStructure.clsMFGJob(gtypConnection)
             Assert.True(objJobs.InsertMFG_Job(typJob, True, gtypConnection), gchlHandler.GetMessageHistory())
 
             Dim typRead As cls_MFG_Job = objJobs.GetMFG_Job(typJob.ID)
             Assert.Equal({"J0001", typJob.ID.ToString, typJob.ID.ToString}, {typRead.JobNumber, typRead.ParentJobID.ToString, typRead.TopMostJobID.ToString})
-            Assert.Equal({lFrame, lLeg}, typRead.Processes.Select(Function(p) p.ProductID))
+            Assert.Equal({lChair, lFrame, lLeg, lSeat}, typRead.Processes.Select(Function(p) p.ProductID))
             ' The operations hang on the job's own copies of the parts.
             Dim dtvOperations As DataView = New DBStructure.clsMFGJobOperation(gtypConnection).GetMFGJobOperationLines(typJob.ID)
-            Assert.Equal({"10 Cut WELD " & typRead.Processes(1).ID, "20 Weld WELD " & typRead.Processes(0).ID},
+            Assert.Equal({"10 Fit seat ASSY " & typRead.Processes(3).ID, "20 Check ASSY " & typRead.Processes(0).ID},
                          dtvOperations.Cast(Of DataRowView).Select(Function(r) CInt(r("OperationNo")) & " " & r("OperationDesc").ToString & " " & r("WorkCentreCode").ToString & " " & r("BOMNodeID").ToString))
+
+            Dim dtsSubJob As DataSet = .GetDataSet("SELECT [ID] FROM [MFG_Job] WHERE [ID] <> @ID", "Table", New Hashtable From {{"@ID", typJob.ID}})
+            Dim typSubJob As cls_MFG_Job = objJobs.GetMFG_Job(CLng(dtsSubJob.Tables(0).Rows.Cast(Of DataRow).Single()(0)))
+            Assert.Equal({"J0001-101", lFrame.ToString, typFrame.ID.ToString, "6", typJob.ID.ToString, typJob.ID.ToString},
+                         {typSubJob.JobNumber, typSubJob.ProductID.ToString, typSubJob.BOMID.ToString, typSubJob.Quantity.ToString, typSubJob.ParentJobID.ToString, typSubJob.TopMostJobID.ToString})
+            Assert.Equal({lFrame, lLeg}, typSubJob.Processes.Select(Function(p) p.ProductID))
         End With
     End Sub
 
