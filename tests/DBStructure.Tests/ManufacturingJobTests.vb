@@ -6,7 +6,7 @@ Imports LANTAVIA.Entities
 ''' saved as its tree and read back with its sub-assemblies expanded, a batch card of a formula with
 ''' the card of its made ingredient, batch cards planned in their work centre's shifts, a production
 ''' line's schedule generated from its cycle, a job with its parts and operations, a formula's costs
-''' and a product's lab tests.
+''' and a product's lab tests and QA property values.
 ''' </summary>
 Public Class ManufacturingJobTests
 
@@ -293,7 +293,7 @@ Public Class ManufacturingJobTests
     End Sub
 
     <Fact>
-    Public Sub LabTests_OfAProduct_AreLinkedAndListed()
+    Public Sub QA_OfAProduct_ListsItsLabTests_AndKeepsOneSetOfPropertyValues()
         With gtypConnection.dbcConnector
             Dim lPaint As Long = AddProduct("PAINT", True)
             Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description]) VALUES ('LAB_TEST', 'VISC', 'Viscosity'), ('LAB_TEST', 'PH', 'Acidity')"))
@@ -301,6 +301,20 @@ Public Class ManufacturingJobTests
             Assert.True(DBStructure.clsQA_ProductLabTest.InsertQA_ProductLabTest(New cls_QA_ProductLabTest With {.ProductID = lPaint, .LabTestID = lPH}, gtypConnection))
             Assert.True(DBStructure.clsQA_ProductLabTest.InsertQA_ProductLabTest(New cls_QA_ProductLabTest With {.ProductID = AddProduct("OTHER", False), .LabTestID = lPH - 1}, gtypConnection))
             Assert.Equal({"PH"}, DBStructure.clsQA_ProductLabTest.GetProductLabTestDetail(lPaint, gtypConnection).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r("Code").ToString))
+
+            ' The product's measured properties, entered twice as the QA screen saves them: the second entry replaces the first.
+            Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description]) VALUES ('QA_PROPERTY_CATEGORY_GROUP', 'FLOW', 'Flow')"))
+            Assert.True(.ExecSQL("INSERT INTO [QA_MasterProperties] ([CategoryPID], [Property], [Description]) VALUES (@Flow, 'VISC', 'Viscosity')", New Hashtable From {{"@Flow", .Identity}}))
+            Dim lViscosity As Long = .Identity
+            For Each dblValue As Double In {7.25, 8.5}
+                Dim typValue As New cls_QA_PropertyValue With {.ProductID = lPaint}
+                typValue.Lines.Add(New cls_QA_PropertyValueLine With {.LineNo = 1, .MasterPropertyID = lViscosity, .ValueNumber = dblValue})
+                Assert.True(DBStructure.clsQA_PropertyValue.SaveQAPropertyValue(typValue, gtypConnection))
+                Assert.True(DBStructure.clsQA_PropertyValueLine.SavePropertyValueLines(typValue, gtypConnection))
+            Next
+            Dim typRead As cls_QA_PropertyValue = DBStructure.clsQA_PropertyValue.GetQA_PropertyValue(lPaint, 0, False, gtypConnection)
+            Assert.Equal({"FLOW VISC 8.5"}, typRead.Lines.Select(Function(l) l._CategoryText & " " & l._Property & " " & l.ValueNumber.ToString(Globalization.CultureInfo.InvariantCulture)))
+            Assert.Equal(1, CInt(.GetDataSet("SELECT COUNT(*) FROM [QA_PropertyValue]").Tables(0).Rows(0)(0)))
         End With
     End Sub
 
