@@ -242,10 +242,13 @@ Partial Public Class clsBatchCard
             If Not IsDBNull(dtrRow("TargetUOMID")) Then typBatchCard.TargetUOMID = CLng(dtrRow("TargetUOMID"))
             If Not IsDBNull(dtrRow("MultipleProdFlag")) Then typBatchCard.MultipleProdFlag = CType(CInt(dtrRow("MultipleProdFlag")), YesNoType)
             If Not IsDBNull(dtrRow("EstDueDate")) Then typBatchCard.EstDueDate = CDate(dtrRow("EstDueDate"))
-            typBatchCard._ProductCode = dtrRow("_ProductCode").ToString
-            typBatchCard._ProductDesc = dtrRow("_ProductDesc").ToString
-            typBatchCard._ProductShortDesc = dtrRow("_ProductShortDesc").ToString
-            typBatchCard._UOMCode = dtrRow("_UOMCode").ToString
+            ' The master batch planning reads its cards with a select of its own, without these.
+            If dtrRow.Table.Columns.Contains("_ProductCode") Then
+                typBatchCard._ProductCode = dtrRow("_ProductCode").ToString
+                typBatchCard._ProductDesc = dtrRow("_ProductDesc").ToString
+                typBatchCard._ProductShortDesc = dtrRow("_ProductShortDesc").ToString
+                typBatchCard._UOMCode = dtrRow("_UOMCode").ToString
+            End If
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
