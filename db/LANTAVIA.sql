@@ -9937,13 +9937,23 @@ GO
 
 
 -- Manufacturing seed: the number series of jobs (the common document number, recorded in
--- [CommonNumber]) and sub-jobs, of the production schedule's VINs (the VIN_PREFIX in force gives the prefix and
--- first number) and run numbers (clsCommonFunctions.GenerateNumber: NumField1 the length, NumField2
--- the first number, TextField1/TextField2 the table and column, TextField3 the prefix).
+-- [CommonNumber]) and sub-jobs, of the production schedule's VINs (the VIN_PREFIX in force gives
+-- the prefix and first number) and run numbers, and of master batches (clsCommonFunctions.
+-- GenerateNumber: NumField1 the length, NumField2 the first number, TextField1/TextField2 the table
+-- and column, TextField3 the prefix).
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES ('AUTO_NUMBER', 'COMMON_NUMBER', 'Common document number', 4, 1, 'CommonNumber', 'DocNumber', 'J')
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES ('AUTO_NUMBER', 'MFG_JOB_SUB', 'Sub-job number (after the parent job''s number and level)', 2, 1, 'MFG_Job', 'JobNumber', '')
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES ('AUTO_NUMBER', 'VIN_NUMBER', 'VIN', 6, 1, 'MFG_ProductionSchedule', 'VIN', '')
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES ('AUTO_NUMBER', 'MFG_RUN_NUMBER', 'Production run number', 6, 1, 'MFG_ProductionSchedule', 'RunNumber', '')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES ('AUTO_NUMBER', 'MASTER_BATCH', 'Master batch number', 6, 1, 'VALLATRO_MasterBatch', 'BatchNumber', 'M')
+-- The batch card statuses the code names that the list above lacks (NumField1 = eBatchCardStatus).
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BATCH_CARD_STATUS', 'NOT_SET', 'Not set', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BATCH_CARD_STATUS', 'UPDATED', 'Updated', 5)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BATCH_CARD_STATUS', 'PENDING', 'Pending', 8)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BATCH_CARD_STATUS', 'SCHEDULED', 'Scheduled', 9)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BATCH_CARD_STATUS', 'CLOSED', 'Closed', 13)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BATCH_CARD_STATUS', 'CONFIRMED', 'Confirmed', 14)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('BATCH_CARD_STATUS', 'RELEASED', 'Released for use', 15)
 -- The messages of the manufacturing classes (Handler.MLMsg_Handler; %V1%, %V2% are the values the call passes).
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmProductionScheduleCreation_1', 'Production line %V1% has no calendar days from %V2%: set up its production year and days first.')
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmProductionScheduleCreation_2', 'Production line %V1% has no active cycle with variants to schedule.')
