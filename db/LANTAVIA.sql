@@ -3141,6 +3141,109 @@ INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('RECOR
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('RECORD_LOCK_TYPE', '246', 'Purchase order cost update', 246)
 GO
 
+-- Pricing (frmPricing, frmPricing_Listing and the pricing classes). The pricing table types
+-- (enumPricingTableType in Code and NumField1; TextField5 its description) that a PRICING_TABLE
+-- row names in its NumField1 (the customer and subcontractor types are seeded with the transport
+-- pricing codes below), the maximum value types of a price (enumMaximumValueType in NumField1;
+-- TextField1 the text the listing shows at the maximum), the pricing types that title the pricing
+-- listing (enumPricingType in Code), one priority per pricing method (EnumPricingMethodPriority
+-- in EnumID) and the pricing preferences users may set (group PRICING, both No).
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '2', 'Creditor', 2, 'Creditor')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '3', 'Charge zone', 3, 'Charge zone')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '4', 'From depot', 4, 'From depot')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '5', 'To depot', 5, 'To depot')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '7', 'Sender area', 7, 'Sender area')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '8', 'Receiver area', 8, 'Receiver area')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '9', 'From zone', 9, 'From zone')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '10', 'To zone', 10, 'To zone')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '11', 'Product', 11, 'Product')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '12', 'Freight type', 12, 'Freight type')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '13', 'Transport mode', 13, 'Transport mode')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '23', 'Sender', 23, 'Sender')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '24', 'Receiver', 24, 'Receiver')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '25', 'Customer group', 25, 'Customer group')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '14', 'Calculation method', 14, 'Calculation method')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '15', 'Reciprocal pricing', 15, 'Reciprocal pricing')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '16', 'Flat or cumulative', 16, 'Flat or cumulative')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '26', 'Value adding type', 26, 'Value adding type')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '17', 'Principal', 17, 'Principal')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '19', 'Sub contractor zone', 19, 'Sub contractor zone')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '20', 'Bin location type', 20, 'Bin location type')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '21', 'Product group', 21, 'Product group')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '22', 'Package type', 22, 'Package type')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '27', 'Fuel price range', 27, 'Fuel price range')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '28', 'Driver', 28, 'Driver')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '29', 'Warehouse', 29, 'Warehouse')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '30', 'Delivery condition', 30, 'Delivery condition')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '31', 'Inventory product', 31, 'Inventory product')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '32', 'Unit of measure', 32, 'Unit of measure')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '49', 'Product style', 49, 'Product style')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '33', 'Charge item', 33, 'Charge item')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '34', 'Carrier', 34, 'Carrier')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '35', 'Route code', 35, 'Route code')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '36', 'Load type', 36, 'Load type')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '37', 'Vehicle type', 37, 'Vehicle type')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '38', 'Service code', 38, 'Service code')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '39', 'Total cubic range', 39, 'Total cubic range')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '40', 'Charge type', 40, 'Charge type')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '41', 'Product type', 41, 'Product type')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '42', 'Total item range', 42, 'Total item range')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '43', 'Bin class', 43, 'Bin class')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '44', 'Pricing group', 44, 'Pricing group')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '45', 'Sales group', 45, 'Sales group')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '46', 'Subcontractor charge account', 46, 'Subcontractor charge account')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '47', 'Micro lab test', 47, 'Micro lab test')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '48', 'Delivery zone', 48, 'Delivery zone')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '50', 'Incoterms', 50, 'Incoterms')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '51', 'Sales order extra charge', 51, 'Sales order extra charge')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '52', 'Extra charge', 52, 'Extra charge')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '53', 'Oversize dimension', 53, 'Oversize dimension')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '54', 'Pallet type', 54, 'Pallet type')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField1]) VALUES ('PRICING_MAX_VALUE_TYPE', 'INFINITE', 'No maximum', 0, '')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField1]) VALUES ('PRICING_MAX_VALUE_TYPE', 'LIMITED', 'Limited to a maximum', 1, 'Maximum')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField1]) VALUES ('PRICING_MAX_VALUE_TYPE', 'CAPPED', 'Capped at a maximum', 2, 'Cap')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PRICINGCODE_TYPE', '0', 'Transport Pricing', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PRICINGCODE_TYPE', '1', 'Warehouse Pricing', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PRICINGCODE_TYPE', '2', 'Volume Pricing', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PRICINGCODE_TYPE', '3', 'Customer Pricing', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PRICINGCODE_TYPE', '8', 'Customer Retail Pricing', 8)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PRICINGCODE_TYPE', '9', 'Supplier Product Pricing', 9)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PRICINGCODE_TYPE', '10', 'Cost Plus Pricing', 10)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PRICINGCODE_TYPE', '11', 'Lab Test Pricing', 11)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PRICINGCODE_TYPE', '12', 'Service Fees', 12)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PRICINGCODE_TYPE', '100', 'Transport Costing', 100)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PRICINGCODE_TYPE', '101', 'Warehouse Costing', 101)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PRICINGCODE_TYPE', '102', 'Inventory Costing', 102)
+INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID], [LastUpdated]) VALUES ('LIST_PRICE', 'List price', 1, 0, GETDATE())
+INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID], [LastUpdated]) VALUES ('PRICE_LEVEL', 'Product price level', 2, 1, GETDATE())
+INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID], [LastUpdated]) VALUES ('CUSTOMER_PRICE', 'Customer price', 3, 2, GETDATE())
+INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID], [LastUpdated]) VALUES ('SPECIAL_PRICE', 'Special price', 4, 3, GETDATE())
+INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID], [LastUpdated]) VALUES ('VOLUME_PRICE', 'Volume price', 5, 4, GETDATE())
+INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID], [LastUpdated]) VALUES ('CUST_DISC_VOL', 'Customer discount volume', 6, 5, GETDATE())
+INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID], [LastUpdated]) VALUES ('CUST_PROD_VOL', 'Customer product pricing volume', 7, 6, GETDATE())
+INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID], [LastUpdated]) VALUES ('PGROUP_DISC_VOL', 'Pricing group discount volume', 8, 7, GETDATE())
+INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID], [LastUpdated]) VALUES ('PGROUP_PRICE_VOL', 'Pricing group price volume', 9, 8, GETDATE())
+INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID], [LastUpdated]) VALUES ('COST_PLUS_VOL', 'Cost plus price volume', 10, 9, GETDATE())
+INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID], [LastUpdated]) VALUES ('CUST_DISC_AREA_VOL', 'Customer discount area volume', 11, 10, GETDATE())
+INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID], [LastUpdated]) VALUES ('CUST_PROD_AREA_VOL', 'Customer product pricing area volume', 12, 11, GETDATE())
+INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID], [LastUpdated]) VALUES ('PGRP_DISC_AREA_VOL', 'Pricing group discount area volume', 13, 12, GETDATE())
+INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID], [LastUpdated]) VALUES ('PGRP_PRICE_AREA_VOL', 'Pricing group price area volume', 14, 13, GETDATE())
+INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID], [LastUpdated]) VALUES ('GROUP_SPECIAL_PRICE', 'Group special price', 15, 14, GETDATE())
+INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID], [LastUpdated]) VALUES ('GROUP_PCT_DISCOUNT', 'Group percentage discount', 16, 15, GETDATE())
+INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID], [LastUpdated]) VALUES ('PROMOTION_PRICE', 'Promotion price', 17, 16, GETDATE())
+INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID], [LastUpdated]) VALUES ('SALES_ORDER_LINE', 'Sales order line price', 18, 17, GETDATE())
+INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID], [LastUpdated]) VALUES ('MANUAL_DISCOUNT', 'Manual discount', 19, 18, GETDATE())
+INSERT INTO [Param] ([Param], [Code], [Description]) VALUES ('CLIENT_PREFERENCES_GROUPNAME', 'PRICING', 'Pricing')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField1], [FlagField1], [FlagField2], [FlagField3], [LastUpdated])
+    SELECT 'CLIENT_PREFERENCES_FIELDS', 'SHOW_PRICING_COMMENTS', 'Show the comments of a price', [ID], 'YESNO', 1, 1, 1, GETDATE() FROM [Param] WHERE [Param] = 'CLIENT_PREFERENCES_GROUPNAME' AND [Code] = 'PRICING'
+INSERT INTO [ClientPreferences] ([GroupNameID], [FieldName], [DefaultID], [LastUpdated])
+    SELECT G.[ID], 'SHOW_PRICING_COMMENTS', N.[ID], GETDATE() FROM [Param] AS G, [Param] AS N WHERE G.[Param] = 'CLIENT_PREFERENCES_GROUPNAME' AND G.[Code] = 'PRICING' AND N.[Param] = 'YESNO' AND N.[Code] = 'No'
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField1], [FlagField1], [FlagField2], [FlagField3], [LastUpdated])
+    SELECT 'CLIENT_PREFERENCES_FIELDS', 'SHOW_PRICES_INCLUDING_GST', 'Show price level prices including tax', [ID], 'YESNO', 1, 1, 1, GETDATE() FROM [Param] WHERE [Param] = 'CLIENT_PREFERENCES_GROUPNAME' AND [Code] = 'PRICING'
+INSERT INTO [ClientPreferences] ([GroupNameID], [FieldName], [DefaultID], [LastUpdated])
+    SELECT G.[ID], 'SHOW_PRICES_INCLUDING_GST', N.[ID], GETDATE() FROM [Param] AS G, [Param] AS N WHERE G.[Param] = 'CLIENT_PREFERENCES_GROUPNAME' AND G.[Code] = 'PRICING' AND N.[Param] = 'YESNO' AND N.[Code] = 'No'
+GO
+
 -- ---------------------------------------------------------------- Grid configurations of the listings and grids the jobs open
 -- A listing (AdvancedSearch.Listing) reads the rows named by its form's Name: column 0 is the ID
 -- it hands back, column 1 the code. Its filter is put around the query, so the columns it names
@@ -6541,11 +6644,11 @@ INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INTER
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INTERNAL_PRICING_CODE', '4554', 'Contractor onforwarding minimum', 4554)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '1', 'Customer', 1, 'Customer')
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '18', 'Subcontractor', 18, 'Subcontractor')
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) SELECT 'PRICING_TABLE', 'DEBTOR', 'Customer', [ID] FROM [Param] WHERE [Param] = 'PRICING_TABLE_TYPE_ENUM' AND [Code] = '1'
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) SELECT 'PRICING_TABLE', 'CUSTOMER', 'Customer', [ID] FROM [Param] WHERE [Param] = 'PRICING_TABLE_TYPE_ENUM' AND [Code] = '1'
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) SELECT 'PRICING_TABLE', 'SUBCONTRACTOR', 'Subcontractor', [ID] FROM [Param] WHERE [Param] = 'PRICING_TABLE_TYPE_ENUM' AND [Code] = '18'
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [NumField3], [NumField4], [NumField5], [NumField6], [NumField7], [NumField8], [NumField9], [NumField10], [NumField11], [NumField12], [NumField13], [FlagField1], [FlagField2], [FlagField3], [FlagField4], [FlagField5], [TextField3])
     SELECT 'PRICING_CODE', 'GENERAL', 'General freight', T.[ID], 0, 0, 0, 0, 0, 0, 0, 0, I.[ID], 0, 0, 0, 1, 0, 0, 0, 0, '0' FROM [Param] AS T, [Param] AS I
-    WHERE T.[Param] = 'PRICING_TABLE' AND T.[Code] = 'DEBTOR' AND I.[Param] = 'INTERNAL_PRICING_CODE' AND I.[Code] = '100'
+    WHERE T.[Param] = 'PRICING_TABLE' AND T.[Code] = 'CUSTOMER' AND I.[Param] = 'INTERNAL_PRICING_CODE' AND I.[Code] = '100'
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [NumField3], [NumField4], [NumField5], [NumField6], [NumField7], [NumField8], [NumField9], [NumField10], [NumField11], [NumField12], [NumField13], [FlagField1], [FlagField2], [FlagField3], [FlagField4], [FlagField5], [TextField3])
     SELECT 'PRICING_CODE', 'TRANSPORT_DEFAULT', 'Transport default costing', T.[ID], 0, 0, 0, 0, 0, 0, 0, 0, I.[ID], 0, 0, 0, 1, 0, 0, 0, 0, '100' FROM [Param] AS T, [Param] AS I
     WHERE T.[Param] = 'PRICING_TABLE' AND T.[Code] = 'SUBCONTRACTOR' AND I.[Param] = 'INTERNAL_PRICING_CODE' AND I.[Code] = '4540'

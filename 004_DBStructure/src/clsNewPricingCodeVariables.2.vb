@@ -158,7 +158,8 @@ Partial Public Class clsNewPricingCodeVariables
     ''' Loads pricing code lPricingCodeID (a PRICING_CODE parameter): its internal pricing code
     ''' (NumField10), its main pricing type (TextField3) and its tables. Slots 1 to 9 of the code
     ''' name their PRICING_TABLE parameter in NumField1 to NumField9, slots 10 to 12 in NumField11 to
-    ''' NumField13; a table's PRICING_TABLE_TYPE_ENUM parameter (its NumField1) gives the table type.
+    ''' NumField13; a table's PRICING_TABLE_TYPE_ENUM parameter (its NumField1) gives the table type,
+    ''' its PRICING_CODE_TABLE_FEATURES row whether the table may be left blank.
     ''' </summary>
     Private Sub LoadPricingCode(ByVal lPricingCodeID As Long)
         Try
@@ -177,6 +178,7 @@ Partial Public Class clsNewPricingCodeVariables
                         typTable.TableParamClass = _typConnection.prmParameters.GetParamClass("PRICING_TABLE", lTableParamID)
                         typTable.TableEnumParamClass = _typConnection.prmParameters.GetParamClass("PRICING_TABLE_TYPE_ENUM", CLng(typTable.TableParamClass.NumField1))
                         typTable.TableTypeEnum = CType(CInt(typTable.TableEnumParamClass.NumField1), enumPricingTableType)
+                        typTable.AllowBlanks = clsPricingCode.GetPricingCodeTableFeatureFlag(_typConnection, lPricingCodeID, lTableParamID, clsPricingCode.enumPricingTableFeature.AllowBlanks)
                         CodeTablesList.Add(typTable)
                     End If
                 Next

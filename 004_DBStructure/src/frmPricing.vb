@@ -185,6 +185,11 @@ Partial Public Class frmPricing
                 PricingTableBox(iLine).CentralHandler = _typConnection.chlHandler
             Next
             clsPricingAuditLog.SetGrid(_typConnection, grdPricingAuditLog)
+            ' The comments are kept where the SHOW_PRICING_COMMENTS preference is Yes (the listing shows them then).
+            lblComments.Visible = clsClientPreferences.GetClientPrefDefaultID("SHOW_PRICING_COMMENTS", _typConnection) = clsYesNoVar.Yes(_typConnection)
+            txtComments.Visible = lblComments.Visible
+            ' The designer lays Save as New over Save: it stands beside it while a stored pricing is on screen.
+            btnSaveAsNew.Left = btnSave.Left - btnSaveAsNew.Width - 6
 
             If _typPricingHeader.PricingCodeID > 0 Then
                 LoadRecord()
@@ -360,6 +365,7 @@ Partial Public Class frmPricing
             ' Only a limited or capped type takes a quantity.
             txtMaximumQty.Visible = UsesMaximumQty()
             lblMaximumValue.Visible = UsesMaximumQty()
+            clsCommonFunctions.ChangeReadonlyAdvTextbox(txtMaximumQty, Not UsesMaximumQty(), _typConnection)
             If Not UsesMaximumQty() Then txtMaximumQty.Text = ""
         Catch ex As Exception
             _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
@@ -442,6 +448,21 @@ Partial Public Class frmPricing
         Return CInt(sControlName.Substring(sControlName.LastIndexOf("_"c) + 1))
     End Function
 
+    ''' <summary>
+    ''' The listing a table slot browses: the client's listing of the table type's rows; none for a
+    ''' type without one.
+    ''' </summary>
+    Private Function TableListingName(ByVal eTableType As enumPricingTableType) As String
+        Select Case eTableType
+            Case enumPricingTableType.Debtor : Return "mnudebtor_listbox"
+            Case enumPricingTableType.Creditor : Return "mnuCreditor_Listbox"
+            Case enumPricingTableType.Product : Return "mnuIMS_Product_Listbox"
+            Case enumPricingTableType.Warehouse : Return "mnuWarehouse_Listbox"
+            Case enumPricingTableType.Driver : Return "mnudriver_listbox"
+        End Select
+        Return ""
+    End Function
+
     Private Function MaximumQtyType() As enumMaximumValueType
         If txtMaximumQtyType.ID <= 0 Then Return enumMaximumValueType.Infinite
         Return CType(clsParamVar.GetEnum(_typConnection, "PRICING_MAX_VALUE_TYPE", txtMaximumQtyType.ID, ReturnTypes.NumField1, False), enumMaximumValueType)
@@ -492,8 +513,7 @@ Partial Public Class frmPricing
                     Else
                         txtTable.DetailsObject = clsPricingTable.GetDetailsObject(typTable)
                         If txtTable.DetailsObject Is Nothing Then txtTable.DetailsObject = New clsGetDetails(typTable.TableParamClass.Description, _typConnection)
-                        ' The designer's listing is the debtors'; other tables have none set.
-                        If typTable.TableTypeEnum <> enumPricingTableType.Debtor Then txtTable.MenuName = ""
+                        txtTable.MenuName = TableListingName(typTable.TableTypeEnum)
                     End If
                     If typTable.TableTypeEnum = enumPricingTableType.Product Then _iProductFieldNum = iLine
                     If typTable.TableTypeEnum = enumPricingTableType.UnitOfMeasure Then _iUOMFieldNum = iLine
@@ -520,6 +540,8 @@ Partial Public Class frmPricing
             lblEndDate.Visible = UsesEndDate()
             dtpEndDate.Visible = UsesEndDate()
             chkRetainEndDate.Visible = UsesEndDate()
+            ' The designer lays the supplier-initiated box where the quantity breaks go: a price without breaks may be a supplier's.
+            chkSupplierInit.Visible = _typPricingCodeVars IsNot Nothing AndAlso Not UsesQtyBreak()
         Catch ex As Exception
             _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
@@ -601,7 +623,11 @@ Partial Public Class frmPricing
                 txtMaximumQtyType.PopulateDetails(If(typMaxType Is Nothing OrElse .ID = 0, -1, typMaxType.ID))
                 txtMaximumQty.Visible = UsesMaximumQty()
                 lblMaximumValue.Visible = UsesMaximumQty()
+                clsCommonFunctions.ChangeReadonlyAdvTextbox(txtMaximumQty, Not UsesMaximumQty(), _typConnection)
                 txtMaximumQty.Text = If(UsesMaximumQty(), .MaximumQty.ToString, "")
+                ' A stored pricing may be saved again as a new effective date, and its dates browsed.
+                btnSaveAsNew.Visible = .ID > 0 And _eMode <> enumFormOpeningMode.VIEW
+                btnBrowseEffectiveDate.Visible = _typPricingHeader.ID > 0
 
                 Dim dtbBreaks As New DataTable("Table")
                 dtbBreaks.Columns.Add("QtyFrom", GetType(Decimal))

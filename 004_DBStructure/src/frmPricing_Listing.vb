@@ -541,7 +541,7 @@ Partial Public Class frmPricing_Listing : Inherits LANTAVIA_DX_Controls.LANTAVIA
     Try
       InitialiseTextBox()
       ' This must be read before ListPricingCode, which passes it to the pricing code query.
-      _lCustomerTableID = _typConnection.prmParameters.GetParamID("PRICING_TABLE", LANTAVIA.Enums.SearchParam_Types.ID, "CUSTOMER", LANTAVIA.Enums.SearchParam_SortByTypes.SortByCode)
+      _lCustomerTableID = _typConnection.prmParameters.GetParamID("PRICING_TABLE", LANTAVIA.Enums.SearchParam_Types.enumID, "CUSTOMER", LANTAVIA.Enums.SearchParam_SortByTypes.SortByCode)
       ListPricingCode()
       ' This is cleared only after the first listing. If Load fails before here, the flag stays
       ' True and every later listing uses the ID-based overload.

@@ -94,7 +94,7 @@ Public Class PricingTests
     Private Shared Function AddCustomerPricingCode(ByRef lCustomerID As Long) As Long
         Dim lEnumID As Long = Exec("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', @Enum, 'Customer', @Enum, 'Customer')",
                                    New Hashtable From {{"@Enum", CInt(enumPricingTableType.Debtor)}})
-        Dim lTableID As Long = Exec("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PRICING_TABLE', 'DEBTOR', 'Customer', @Enum)", New Hashtable From {{"@Enum", lEnumID}})
+        Dim lTableID As Long = Exec("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PRICING_TABLE', 'CUSTOMER', 'Customer', @Enum)", New Hashtable From {{"@Enum", lEnumID}})
         Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [Debtor] ([DebtorNo], [DebtorName]) VALUES ('CUST1', 'First customer')"))
         lCustomerID = CLng(Rows("SELECT [ID] FROM [Debtor] WHERE [DebtorNo] = 'CUST1'")(0)(0))
         Return Exec("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [FlagField1], [TextField3]) VALUES ('PRICING_CODE', 'CUSTRATE', 'Customer rate', @Table, 1, @Type)",

@@ -1007,7 +1007,7 @@ namespace LANTAVIA.Enums
         RecordLock = NumField1, Exclusively = Code_EqualTo,
         ByParamValue = NumField1, eSearchBy_ID = ID, Contains = Code_EqualTo,
         SP_COMPARISONTYPE_ID = ID, SPT_PARAMVAR = NumField1, ID_CODE_FIELDS = ID, Code_1 = NumField1,
-        ParamText = Code_EqualTo, Details = Code_EqualTo,
+        ParamText = Code_EqualTo, Details = Code_EqualTo, enumID = Code_EqualTo,
         STRING = Code_EqualTo, Search_By_Code = ID, Digit = ID, SearchCriteria = NumField1,
         ComboList = ID, AllTypes = NumField1,
         ByTypeOther_CompanyCarrierFarmVesselAgentID_Text = NumField1, Failsafe = Description,
