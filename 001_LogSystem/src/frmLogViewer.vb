@@ -42,6 +42,10 @@ Public Class frmLogViewer
             ' cover the whole current day.
             dtpFrom.Value = New System.DateTime(Now.Year, Now.Month, Now.Day)
             dtpTo.Value = New System.DateTime(Now.Year, Now.Month, Now.Day, 23, 59, 59)
+            ' The range set here is the listing's filter (GetLog), so its pickers are shown with it.
+            For Each ctlRange As Control In {Label1, Label2, dtpFrom, dtpTo}
+                ctlRange.Visible = True
+            Next
         Catch ex As Exception
             gchlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try
@@ -108,8 +112,8 @@ Public Class frmLogViewer
 
         Try
             Dim sWhere As String = ""
-            ' The designer creates both pickers with Visible = False. Unless they are shown, no
-            ' WHERE clause is added and the whole table is listed.
+            ' The designer creates both pickers with Visible = False; Initialise shows them. Until
+            ' then no WHERE clause is added and the whole table is listed.
             If dtpFrom.Visible Or dtpTo.Visible Then
                 sWhere = " WHERE " & vbCrLf
                 sWhere &= " [DateTime] >= " & gdbcConnector.Date2SQL(dtpFrom.Value) & vbCrLf

@@ -142,7 +142,8 @@ Partial Public Class clsNewPricingCodeVariables : Implements INewPricingCodeVari
                         lstColumnList.Add(typColumnInfo)
                     End If
 
-                Case enumPricingTableType.UnitOfMeasure
+                Case enumPricingTableType.UnitOfMeasure, enumPricingTableType.Product
+                    ' A product reads the same Code and LongDescription as its join gives them.
                     'Code 1 (UOM ID)
                     typColumnInfo = New cls_TableSQLInfo
                     typColumnInfo.GeneralType = enumGeneralFieldType.NotSpecified

@@ -697,6 +697,8 @@ Partial Public Class frmPromotionPrice
 				txtLookup.CentralHandler = _typConnection.chlHandler
 			Next
 			txtCode.DetailsObject = New clsPromotionPrice
+			' A new promotion's code is typed; a stored one is browsed for.
+			txtCode.SuppressLookup = True
 			txtCustomer.DetailsObject = New clsDebtor
 			txtWarehouse.DetailsObject = New clsWarehouse
 			txtCreditor.DetailsObject = New clsCreditor
@@ -960,6 +962,7 @@ Partial Public Class frmPromotionPrice
 		Try
 			txtCode.PopulateDetails(-1)
 			txtCode.Text = ""
+			clsCommonFunctions.ChangeReadonlyTextbox(CType(txtCode, LANTAVIA_DX_Controls.LANTAVIA_DX_Textbox), _eMode = LANTAVIA.Enums.enumFormOpeningMode.VIEW, _typConnection)
 			ShowPromotionPrice(New LANTAVIA.Entities.cls_PromotionPrice With {.PriceType = _ePriceType})
 			tabDetails.SelectedTabPage = tabQualifying
 		Catch ex As Exception
@@ -1220,8 +1223,8 @@ Partial Public Class frmPromotionPrice
 	End Sub
 
 	''' <summary>
-	''' One customer, one group or several lines. Exclusions apply where the promotion reaches
-	''' more than one customer.
+	''' One customer, one group or several lines. Exclusions apply to a customer group; the
+	''' designer lays them where the lines go.
 	''' </summary>
 	Private Sub rdoCustomer_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles rdoCustomer.CheckedChanged, rdoCustomerGroup.CheckedChanged, rdoMultiCustomer.CheckedChanged
 		Try
@@ -1232,7 +1235,7 @@ Partial Public Class frmPromotionPrice
 			If Not rdoCustomer.Checked Then txtCustomer.PopulateDetails(-1)
 			If Not rdoCustomerGroup.Checked Then txtCustomerGroup.PopulateDetails(-1)
 			grpCustomers.Visible = rdoMultiCustomer.Checked And _ePriceType = LANTAVIA.Enums.ePromotionPriceType.SalesOrder
-			grpCustExclusions.Visible = Not rdoCustomer.Checked And _ePriceType = LANTAVIA.Enums.ePromotionPriceType.SalesOrder
+			grpCustExclusions.Visible = rdoCustomerGroup.Checked And _ePriceType = LANTAVIA.Enums.ePromotionPriceType.SalesOrder
 		Catch ex As Exception
 			_typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
 		End Try
