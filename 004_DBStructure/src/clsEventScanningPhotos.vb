@@ -97,7 +97,7 @@ Public Class clsEventScanningPhotos
     Public Shared Function GetSQL_Delete_EventScanningPhoto(typPhoto As cls_EventScanningPhotos, typConnection As LANTAVIA.Interfaces.IConnectionVars) As String
         GetSQL_Delete_EventScanningPhoto = ""
         Try
-            GetSQL_Delete_EventScanningPhoto = " DELETE FROM [TMS_EventScanningPhotos] "
+            GetSQL_Delete_EventScanningPhoto = " DELETE FROM [EventScanningPhotos] "
             GetSQL_Delete_EventScanningPhoto += " WHERE "
             GetSQL_Delete_EventScanningPhoto += " [ID] = " & typPhoto.ID
         Catch ex As Exception

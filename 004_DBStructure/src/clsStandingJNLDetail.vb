@@ -133,7 +133,7 @@ Public Class clsStandingJNLDetail
 
         Try
             sSQL = " INSERT INTO " & vbNewLine
-            sSQL &= " [FMS_StandingStandingJNLDetail] " & vbNewLine
+            sSQL &= " [FMS_StandingJNLDetail] " & vbNewLine
             sSQL &= " ( " & vbNewLine
             sSQL &= "  [JournalHeaderID] " & vbNewLine
             sSQL &= ", [JournalLineNo] " & vbNewLine
