@@ -146,6 +146,13 @@ Friend Module SqlRewrites
         sbText.Append(" "c).Append(cMark).Append(iIndex).Append(cMark).Append(" "c)
     End Sub
 
+    ''' <summary>The mark of the [name] sName in mskSQL.</summary>
+    Friend Function NameMark(ByVal mskSQL As MaskedSql, ByVal sName As String) As String
+        Dim sbMark As New StringBuilder
+        AppendMark(mskSQL, sbMark, IDENT_MARK, "[" & sName & "]")
+        Return sbMark.ToString()
+    End Function
+
     Friend Function Unmask(ByVal sText As String, ByVal mskSQL As MaskedSql) As String
         Return Regex.Replace(sText, "[\x01\x02](\d+)[\x01\x02]", Function(m) mskSQL.Literals(CInt(m.Groups(1).Value)))
     End Function
@@ -197,9 +204,9 @@ Friend Module SqlRewrites
         Do While i < sText.Length
             Dim c As Char = sText(i)
             If c = "("c Then
-                iDepth += 1 : i += 1
+                iDepth += 1 : i += 1 : sPrev = ""
             ElseIf c = ")"c Then
-                iDepth -= 1 : i += 1
+                iDepth -= 1 : i += 1 : sPrev = ""
             ElseIf c = ";"c AndAlso iDepth <= 0 Then
                 Flush(i) : iStart = i + 1 : i += 1
             ElseIf (Char.IsLetter(c) OrElse c = "_"c OrElse c = "@"c) AndAlso (i = 0 OrElse Not IsWordChar(sText(i - 1))) Then
@@ -658,6 +665,14 @@ Friend Module SqlRewrites
         Dim sSets As String = sText.Substring(mtcUpdate.Length, iFrom - mtcUpdate.Length)
         Dim sFrom As String = If(iWhere < 0, sText.Substring(iFrom + 4), sText.Substring(iFrom + 4, iWhere - iFrom - 4))
         Dim lstConditions As New List(Of String)
+        ' FROM ( t JOIN x ON .. ): brackets round the whole of the joined sources change nothing.
+        Dim iClose As Integer
+        Do While Regex.IsMatch(sFrom, "^\s*\((?!\s*SELECT\b)", RX_OPT)
+            Dim iOpen As Integer = sFrom.IndexOf("("c)
+            SplitArguments(sFrom, iOpen + 1, iClose)
+            If iClose < 0 OrElse sFrom.Substring(iClose + 1).Trim() <> "" Then Exit Do
+            sFrom = sFrom.Substring(iOpen + 1, iClose - iOpen - 1)
+        Loop
 
         Dim sTarget As String = mtcUpdate.Groups(1).Value
         Dim sTable As String = sTarget
@@ -665,11 +680,12 @@ Friend Module SqlRewrites
         Dim bFound As Boolean = False
         Dim lstOthers As New List(Of String)
         Dim lstSources As List(Of TableSource) = SplitSources(sFrom)
-        If lstSources.Count > 1 AndAlso lstSources.Skip(1).All(Function(typJoin) typJoin.JoinWord.StartsWith("LEFT")) Then
+        If lstSources.Skip(1).Any(Function(typJoin) typJoin.JoinWord.StartsWith("LEFT")) AndAlso
+           lstSources.Skip(1).All(Function(typJoin) typJoin.JoinWord.StartsWith("LEFT") OrElse typJoin.JoinWord = "JOIN" OrElse typJoin.JoinWord = "INNER JOIN") Then
             Dim sFirstName As String = "", sFirstAlias As String = ""
             SourceNames(lstSources(0).Source, sFirstName, sFirstAlias)
             If Not PlainName(sFirstAlias, mskSQL).Equals(PlainName(sTarget, mskSQL), StringComparison.OrdinalIgnoreCase) Then Return sText
-            Return RewriteUpdateLeftJoin(sFirstName, sFirstAlias, sSets, lstSources, If(iWhere < 0, "", sText.Substring(iWhere)))
+            Return RewriteUpdateLeftJoin(sFirstName, sFirstAlias, sSets, lstSources, If(iWhere < 0, "", " WHERE " & sText.Substring(iWhere + 5)))
         End If
         For Each typSource As TableSource In lstSources
             If typSource.JoinWord <> "" AndAlso typSource.JoinWord <> "JOIN" AndAlso typSource.JoinWord <> "INNER JOIN" Then Return sText
@@ -705,9 +721,10 @@ Friend Module SqlRewrites
     End Function
 
     ''' <summary>
-    ''' UPDATE t SET a = e FROM t LEFT JOIN x ON c .. WHERE w becomes UPDATE t SET a = (SELECT e FROM
-    ''' (SELECT 1) LEFT JOIN x ON c ..) WHERE w: each row of t gets its value of e, with x's columns
-    ''' NULL where nothing joins, as in SQL Server. t is the first source.
+    ''' UPDATE t SET a = e FROM t LEFT JOIN x ON c [INNER JOIN ..] .. WHERE w becomes UPDATE t SET a =
+    ''' (SELECT e FROM (SELECT 1) LEFT JOIN x ON c .. WHERE w) WHERE EXISTS (SELECT 1 FROM (SELECT 1)
+    ''' LEFT JOIN x ON c .. WHERE w): each row of t that the joins and w keep gets its value of e, with
+    ''' x's columns NULL where nothing joins, as in SQL Server. t is the first source.
     ''' </summary>
     Private Function RewriteUpdateLeftJoin(ByVal sName As String, ByVal sAlias As String, ByVal sSets As String, ByVal lstSources As List(Of TableSource), ByVal sWhere As String) As String
         Dim sJoins As String = String.Join(" ", lstSources.Skip(1).Select(Function(typSource) typSource.JoinWord & " " & typSource.Source & " ON " & typSource.Condition))
@@ -719,15 +736,16 @@ Friend Module SqlRewrites
             Dim sSet As String = If(iComma < 0, sSets.Substring(iSetStart), sSets.Substring(iSetStart, iComma - iSetStart))
             Dim iEquals As Integer = sSet.IndexOf("="c)
             Dim sColumn As String = Regex.Replace(sSet.Substring(0, iEquals), "^\s*(\x02\d+\x02|\w+)\s*\.\s*", " ")
-            sbSets.Append(sColumn & "= (SELECT " & sSet.Substring(iEquals + 1) & " FROM (SELECT 1) AS StandIn_One " & sJoins & ")").Append(If(iComma < 0, "", ","))
+            sbSets.Append(sColumn & "= (SELECT " & sSet.Substring(iEquals + 1) & " FROM (SELECT 1) AS StandIn_One " & sJoins & sWhere & ")").Append(If(iComma < 0, "", ","))
             iSetStart = iComma + 1
         Loop While iComma >= 0
-        Return "UPDATE " & sName & If(sAlias.Equals(sName, StringComparison.OrdinalIgnoreCase), "", " AS " & sAlias) & " SET " & sbSets.ToString() & " " & sWhere
+        Return "UPDATE " & sName & If(sAlias.Equals(sName, StringComparison.OrdinalIgnoreCase), "", " AS " & sAlias) & " SET " & sbSets.ToString() &
+               " WHERE EXISTS (SELECT 1 FROM (SELECT 1) AS StandIn_One " & sJoins & sWhere & ")"
     End Function
 
-    ''' <summary>DELETE t FROM t JOIN .. WHERE w becomes DELETE FROM t WHERE rowid IN (SELECT t.rowid FROM t JOIN .. WHERE w).</summary>
+    ''' <summary>DELETE [FROM] t FROM t JOIN .. WHERE w becomes DELETE FROM t WHERE rowid IN (SELECT t.rowid FROM t JOIN .. WHERE w).</summary>
     Private Function RewriteDeleteFrom(ByVal sText As String, ByVal mskSQL As MaskedSql) As String
-        Dim mtcDelete As Match = Regex.Match(sText, "^\s*DELETE\s+(?!FROM\b)(\S+)\s+FROM\b", RX_OPT)
+        Dim mtcDelete As Match = Regex.Match(sText, "^\s*DELETE\s+(?:FROM\s+)?(?!FROM\b)(\S+)\s+FROM\b", RX_OPT)
         If Not mtcDelete.Success Then Return sText
         Dim sTarget As String = mtcDelete.Groups(1).Value
         Dim sRest As String = sText.Substring(mtcDelete.Length)

@@ -4,7 +4,8 @@
 ' WHILE and BEGIN .. END, and hands each statement, rewritten, to SQLite. Result sets come back as DataTables through a DataTableReader. A CREATE FUNCTION or
 ' CREATE PROCEDURE batch keeps its text in the database: a function is put in place of its calls,
 ' a procedure's statements run on EXEC with its arguments bound. A CREATE TABLE gets triggers
-' that store its bit columns as SQL Server does.
+' that store its bit columns as SQL Server does; an INSERT without a column list gets the
+' table's columns but its identity.
 Imports System.Text.RegularExpressions
 
 Public Class StandInCommand
@@ -236,10 +237,8 @@ Public Class StandInCommand
 
     ''' <summary>Keeps a function or procedure of the schema, as written, in the database (StandIn_Routine) and in the connection.</summary>
     Private Sub CreateRoutine(ByVal sName As String, ByVal rtnCreated As SqlRewrites.Routine)
-        Using cmdSqlite As New SqliteCommand("CREATE TABLE IF NOT EXISTS [StandIn_Routine] ([Name] TEXT PRIMARY KEY COLLATE NOCASE, [Definition] TEXT); " &
-                                             "INSERT OR REPLACE INTO [StandIn_Routine] ([Name], [Definition]) VALUES (@Name, @Definition)", _conConnection.InnerConnection)
-            Dim trnCurrent As StandInTransaction = If(_trnTransaction, _conConnection.CurrentTransaction)
-            If trnCurrent IsNot Nothing AndAlso trnCurrent.InnerTransaction IsNot Nothing Then cmdSqlite.Transaction = trnCurrent.InnerTransaction
+        Using cmdSqlite As SqliteCommand = InnerCommand("CREATE TABLE IF NOT EXISTS [StandIn_Routine] ([Name] TEXT PRIMARY KEY COLLATE NOCASE, [Definition] TEXT); " &
+                                                        "INSERT OR REPLACE INTO [StandIn_Routine] ([Name], [Definition]) VALUES (@Name, @Definition)")
             cmdSqlite.Parameters.Add(New SqliteParameter("@Name", sName))
             cmdSqlite.Parameters.Add(New SqliteParameter("@Definition", _sCommandText))
             cmdSqlite.ExecuteNonQuery()
@@ -334,12 +333,11 @@ Public Class StandInCommand
         Next
         sUnit = Regex.Replace(sUnit, "@@FETCH_STATUS\b", typState.FetchStatus.ToString(), RegexOptions.IgnoreCase)
         sUnit = SqlRewrites.InlineFunctions(sUnit, typState.Masked, _conConnection.Functions, AddressOf TableFunctionColumns)
+        sUnit = InsertColumnList(sUnit, typState.Masked)
         Dim sSQL As String = SqlRewrites.Unmask(SqlRewrites.RewriteStatement(sUnit, typState.Masked), typState.Masked)
         Dim dtResult As DataTable = Nothing
 
-        Using cmdSqlite As New SqliteCommand(sSQL, _conConnection.InnerConnection)
-            Dim trnCurrent As StandInTransaction = If(_trnTransaction, _conConnection.CurrentTransaction)
-            If trnCurrent IsNot Nothing AndAlso trnCurrent.InnerTransaction IsNot Nothing Then cmdSqlite.Transaction = trnCurrent.InnerTransaction
+        Using cmdSqlite As SqliteCommand = InnerCommand(sSQL)
             cmdSqlite.CommandTimeout = CommandTimeout
             For Each prmCaller As SqliteParameter In _cmdParameters.Parameters
                 If Not typState.UsesCommandParameters Then Exit For
@@ -365,6 +363,36 @@ Public Class StandInCommand
         End Using
 
         Return dtResult
+    End Function
+
+    ''' <summary>An SQLite command on the SQLite connection that commands run on, in the current transaction.</summary>
+    Private Function InnerCommand(ByVal sSQL As String) As SqliteCommand
+        Dim cmdSqlite As New SqliteCommand(sSQL, _conConnection.InnerConnection)
+        Dim trnCurrent As StandInTransaction = If(_trnTransaction, _conConnection.CurrentTransaction)
+        If trnCurrent IsNot Nothing AndAlso trnCurrent.InnerTransaction IsNot Nothing Then cmdSqlite.Transaction = trnCurrent.InnerTransaction
+        Return cmdSqlite
+    End Function
+
+    ''' <summary>
+    ''' INSERT INTO t SELECT/VALUES .. without a column list: SQL Server fills the columns after t's
+    ''' identity column, SQLite every column; the statement gets the list of t's other columns.
+    ''' </summary>
+    Private Function InsertColumnList(ByVal sUnit As String, ByVal mskSQL As SqlRewrites.MaskedSql) As String
+        Dim mtcInsert As Match = Regex.Match(sUnit, "^\s*INSERT\s+(?:INTO\s+)?(\x02\d+\x02|\[[^\]]+\]|\w+)\s*(?=SELECT\b|VALUES\b|\(\s*SELECT\b)", RegexOptions.IgnoreCase)
+        If Not mtcInsert.Success Then Return sUnit
+        Dim lstColumns As New List(Of String)
+        Dim bIdentity As Boolean = False
+        Using cmdColumns As SqliteCommand = InnerCommand("SELECT [name], [pk] = 1 AND EXISTS (SELECT 1 FROM sqlite_master WHERE [name] = @Table COLLATE NOCASE AND instr(upper([sql]), 'AUTOINCREMENT') > 0) " &
+                                                         "FROM pragma_table_info(@Table) ORDER BY [cid]")
+            cmdColumns.Parameters.Add(New SqliteParameter("@Table", SqlRewrites.PlainName(mtcInsert.Groups(1).Value, mskSQL)))
+            Using rdrColumns As SqliteDataReader = cmdColumns.ExecuteReader()
+                Do While rdrColumns.Read()
+                    If Convert.ToInt64(rdrColumns.GetValue(1)) = 1 Then bIdentity = True Else lstColumns.Add(SqlRewrites.NameMark(mskSQL, rdrColumns.GetString(0)))
+                Loop
+            End Using
+        End Using
+        If Not bIdentity Then Return sUnit
+        Return sUnit.Substring(0, mtcInsert.Length) & " (" & String.Join(", ", lstColumns) & ") " & sUnit.Substring(mtcInsert.Length)
     End Function
 
     ''' <summary>

@@ -6,7 +6,7 @@ Imports LANTAVIA.Enums
 ''' <summary>
 ''' Jobs that look list rows up by their enum value (clsParamVar.GetID / GetEnum on the list's
 ''' NumField1), each on a new stand-in database of its own with the seed user logged in: a manifest
-''' in transit arriving, an invoiced stock order left unpriced.
+''' in transit arriving, a customer order just entered cancelled, an invoiced stock order left unpriced.
 ''' </summary>
 Public Class ListLookupTests
 
@@ -48,6 +48,49 @@ Public Class ListLookupTests
         Assert.Equal(CInt(eFleetStatus.Available), EnumOf("Fleet", "FleetStatusID", 1))
         Dim sMessages As String = gchlHandler.GetMessageHistory()
         Assert.True(sMessages = "", sMessages)
+    End Sub
+
+    <Fact>
+    Public Sub JustEnteredCustomerOrder_IsCancelled()
+        StartWithNewDatabase("ListLookupCancelTest")
+        ' Ten in a bin; an order of four entered on it, its batch line committed and reserved there.
+        Dim lID As Func(Of String, Hashtable, Long) = Function(sSQL, htValues)
+                                                          Assert.True(gtypConnection.dbcConnector.ExecSQL(sSQL, htValues))
+                                                          Return gtypConnection.dbcConnector.Identity
+                                                      End Function
+        Dim lDebtorID As Long = lID("INSERT INTO [Debtor] ([DebtorNo], [DebtorName]) VALUES ('CUST1', 'Customer One')", Nothing)
+        Dim lPrincipalID As Long = lID("INSERT INTO [WMS_Principal] ([CustomerID]) VALUES (@DebtorID)", New Hashtable From {{"@DebtorID", lDebtorID}})
+        Dim lWarehouseID As Long = lID("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES ('WH1', 'WH1')", Nothing)
+        Dim lBinID As Long = lID("INSERT INTO [WMS_BinLocation] ([Code], [Description], [WarehouseID]) VALUES ('A-01', 'A-01', @WarehouseID)", New Hashtable From {{"@WarehouseID", lWarehouseID}})
+        Dim lProductID As Long = lID("INSERT INTO [Product] ([Code], [ShortDescription], [LongDescription]) VALUES ('BOLT', 'BOLT', 'BOLT')", Nothing)
+        Assert.True(clsProductWarehouse.InsertWMS_ProdWH(gtypConnection, New cls_WMS_ProdWH With {.ProductID = lProductID, .WarehouseID = lWarehouseID, .PrincipalID = lPrincipalID, .Active = YesNoType.Yes}))
+        Assert.True(clsStockAdjustment.SaveStockAdjustment({New cls_WMS_StockTransaction With {
+            .PrincipalID = lPrincipalID, .WarehouseID = lWarehouseID, .ProductID = lProductID, .BinLocationID = lBinID, .Qty = 10, .TransactionQty = 10,
+            .TransactionType = StockTransType.STOCKADJUST, .TransactionDate = Now, .DocumentDate = Today, .UserID = gchlHandler.UserID, .Reference = "Count"}}, gtypConnection))
+        Dim typOrder As New cls_CustomerOrder With {.OrderNo = "CO1", .CustomerID = lDebtorID, .PrincipalID = lPrincipalID, .WarehouseID = lWarehouseID, .OrderDate = Today, .DeliveryDate = Today,
+            .DateEntered = Now, .LastUpdated = Now, .DeliveryRequired = YesNoType.No, .ReleaseForPicking = YesNoType.No,
+            .OperationalStatusID = clsParamVar.GetID(gtypConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.OpenOriginal),
+            .FinancialStatusID = clsParamVar.GetID(gtypConnection, "CUSTOMER_ORDER_FINANCIAL_STATUS", eCustOrdFinancialStatus.Entered)}
+        typOrder.CustomerOrderLines.Add(New cls_CustomerOrderLine With {.LineNumber = "1", .ProductID = lProductID, .QtyOrdered = 4, .SOHQuantity = 4})
+        With gtypConnection.dbcConnector
+            Assert.True(.BeginTransaction())
+            Assert.True(.ExecTransaction(clsCustomerOrder.GetSQL_Insert_CustomerOrder(typOrder, gtypConnection)))
+            typOrder.ID = .Identity
+            Assert.True(clsCustomerOrder.UpdateCustomerOrder(typOrder, False, False, gtypConnection, Nothing, True))
+            Assert.True(clsCustomerOrderBatchDetail.SaveCustomerOrderBatchDetais(New List(Of cls_CustomerOrderBatchDetail) From {New cls_CustomerOrderBatchDetail With {
+                .CustomerOrderID = typOrder.ID, .CustomerOrderLineID = typOrder.CustomerOrderLines(0).ID, .ProductID = lProductID, .QtyOrdered = 4, .SOHQtyOrdered = 4,
+                .QtyShipped = 4, .SOHQtyShipped = 4, .ProdWHBatchBinID = CLng(gtypConnection.dbcConnector.GetDataSet("SELECT [ID] FROM [WMS_ProdWHBatchBin]").Tables(0).Rows(0)(0))}}, gtypConnection))
+            Assert.True(.ExecTransaction(clsCustomerOrderLine.GetSQL_ReApplyCommittments(typOrder.ID, gtypConnection, True, False, 0)), "" & .GetErrorException?.Message)
+            Assert.True(.CommitTransaction())
+        End With
+        Dim fnStock As Func(Of String) = Function() String.Join(":", gtypConnection.dbcConnector.GetDataSet("SELECT [Batch].[CommittedQty], [Bin].[ReservedQty], [Bin].[SOHQty] FROM [WMS_ProdWHBatch] AS [Batch], [WMS_ProdWHBatchBin] AS [Bin]").Tables(0).Rows(0).ItemArray.Select(Function(o) CDec(o)))
+        Assert.Equal("4:4:10", fnStock())
+
+        ' Cancelled: both statuses say so, and the stock is neither committed nor reserved any more.
+        Assert.True(clsCustomerOrder.CancelCustomerOrder(typOrder.ID, gtypConnection), gchlHandler.GetMessageHistory())
+        Assert.Equal(CInt(eCustOrdPhysicalStatus.Cancelled), EnumOf("CustomerOrder", "OperationalStatusID", typOrder.ID))
+        Assert.Equal(CInt(eCustOrdFinancialStatus.Cancelled), EnumOf("CustomerOrder", "FinancialStatusID", typOrder.ID))
+        Assert.Equal("0:0:10", fnStock())
     End Sub
 
     <Fact>

@@ -190,6 +190,22 @@ Public Class StandInFormsTests
     End Sub
 
     <Fact>
+    Public Sub PalletQueue_InsertsWithoutAColumnList_IntoATableWithAnIdentity_ThenUpdatesThatRow()
+        ' A handheld's pallet count for consignment 5, then a correction of it.
+        Dim sQueue As String = "INSERT INTO [PDA_ConsignmentPalletQueue] ([PDAUID], [ConsignmentID], [PalletCompanyID], [QtyIn], [QtyOut], [PalletTransferNo], [QtyExchange], [LastUserID]) " &
+                               "VALUES (@PDAUID, 5, 2, @QtyIn, 1, 'T1', 0, 0)"
+        Dim fnPallets As Func(Of String) = Function() String.Join(";", gtypConnection.dbcConnector.GetDataSet("SELECT [ID], [ConsignmentID], [PalletCompanyID], [QtyIn], [QtyOut], [PalletTransferNo] FROM [TMS_ConsignmentPallet]").Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(o) If(TypeOf o Is String, o, CDec(o))))))
+        Dim typPallets As New DBStructure.clsTMS_ConsignmentPallet
+        Insert(sQueue, New Hashtable From {{"@PDAUID", "P1"}, {"@QtyIn", 3}})
+        typPallets.ProcessPDAConsignmentPalletQueue(gtypConnection)
+        Assert.Equal("1 5 2 3 1 T1", fnPallets())
+        Insert(sQueue, New Hashtable From {{"@PDAUID", "P2"}, {"@QtyIn", 4}})
+        typPallets.ProcessPDAConsignmentPalletQueue(gtypConnection)
+        Assert.Equal("1 5 2 4 1 T1", fnPallets())
+        Assert.Equal(0, gtypConnection.dbcConnector.GetDataSet("SELECT [ID] FROM [PDA_ConsignmentPalletQueue]").Tables(0).Rows.Count)
+    End Sub
+
+    <Fact>
     Public Sub NewJob_TakesItsNumberOnAConnectionOfItsOwn_WhileTheJobsTransactionIsOpen()
         Insert("INSERT INTO [Param] ([Param], [Code], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES ('AUTO_NUMBER', 'COMMON_NUMBER', 4, 1, 'MFG_Job', 'JobNumber', 'J')", Nothing)
         Dim swWatch As Stopwatch = Stopwatch.StartNew()
