@@ -192,13 +192,14 @@ Friend Module SqlRewrites
         Dim sPrev As String = ""
         Dim bValues As Boolean = False
         Dim bSelect As Boolean = False
+        Dim bSet As Boolean = False
         Dim i As Integer = 0
 
         Dim Flush = Sub(ByVal iEnd As Integer)
                         Dim sUnit As String = sText.Substring(iStart, iEnd - iStart).Trim()
                         If sUnit <> "" Then lstUnits.Add(sUnit)
                         iStart = iEnd
-                        sFirst = "" : bValues = False : bSelect = False
+                        sFirst = "" : bValues = False : bSelect = False : bSet = False
                     End Sub
 
         Do While i < sText.Length
@@ -229,7 +230,9 @@ Friend Module SqlRewrites
                         bBefore = Not (sPrev = "UNION" OrElse sPrev = "ALL" OrElse sPrev = "EXCEPT" OrElse sPrev = "INTERSECT" OrElse sPrev = "AS" OrElse sPrev = "FOR" OrElse
                                        sFirst = "WITH" OrElse (sFirst = "INSERT" AndAlso Not bValues AndAlso Not bSelect))
                     ElseIf sWord = "SET" Then
-                        bBefore = sNext.StartsWith("@") OrElse _sSetOptions.Contains(sNext)
+                        ' UPDATE t SET @v = c = ..: the UPDATE's own SET.
+                        bBefore = (sNext.StartsWith("@") AndAlso Not (sFirst = "UPDATE" AndAlso Not bSet)) OrElse _sSetOptions.Contains(sNext)
+                        bSet = True
                     ElseIf sWord = "BEGIN" Then
                         bBefore = True
                         bAfter = Not (sNext = "TRAN" OrElse sNext = "TRANSACTION")

@@ -225,10 +225,20 @@ Public Class StandInCommand
             Case Else
                 If Not bExecute Then Exit Select
                 Dim mtcAssign As Match = Regex.Match(sUnit, "^SELECT\s+(@\w+)\s*=\s*(.*)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+                Dim mtcNumbering As Match = Regex.Match(sUnit, "^UPDATE\s+(\S+)\s+SET\s+(@\w+)\s*=\s*(\x02\d+\x02|\w+)\s*=(.*?)(\bWHERE\b.*)?$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
                 If mtcAssign.Success Then
                     ' SELECT @var = expression FROM ..: the last row's value.
                     Dim dtValue As DataTable = RunStatement(typState, "SELECT " & mtcAssign.Groups(2).Value, False)
                     If dtValue IsNot Nothing AndAlso dtValue.Rows.Count > 0 Then typState.Variables(mtcAssign.Groups(1).Value) = dtValue.Rows(dtValue.Rows.Count - 1)(0)
+                ElseIf mtcNumbering.Success Then
+                    ' UPDATE t SET @v = c = expression [WHERE w]: row by row, c takes the expression with
+                    ' @v as the row before left it, and @v takes c.
+                    Dim sTable As String = mtcNumbering.Groups(1).Value
+                    For Each drwRow As DataRow In RunStatement(typState, "SELECT rowid FROM " & sTable & " " & mtcNumbering.Groups(5).Value & " ORDER BY rowid", False).Rows
+                        typState.Variables("@StandIn_RowID") = drwRow(0)
+                        RunStatement(typState, "UPDATE " & sTable & " SET " & mtcNumbering.Groups(3).Value & " = " & mtcNumbering.Groups(4).Value & " WHERE rowid = @StandIn_RowID")
+                        typState.Variables(mtcNumbering.Groups(2).Value) = Evaluate(typState, mtcNumbering.Groups(3).Value & " FROM " & sTable & " WHERE rowid = @StandIn_RowID")
+                    Next
                 Else
                     RunStatement(typState, sUnit)
                 End If

@@ -206,6 +206,19 @@ Public Class StandInFormsTests
     End Sub
 
     <Fact>
+    Public Sub JournalFromDistribution_NumbersItsLinesRowByRow_ThroughAVariableInTheUpdate()
+        ' A journal's distribution: two amounts on account 11, one on account 12.
+        Dim lHeaderID As Long = Insert("INSERT INTO [FMS_JournalHeader] ([JournalDescription]) VALUES ('Depreciation')", Nothing)
+        For Each oRow As Object() In {New Object() {11, 5}, New Object() {12, -7}, New Object() {11, 2}}
+            Insert("INSERT INTO [FMS_DistributionDetail] ([JournalHeaderID], [GL_AccountID], [GL_LocationID], [Amount], [ExchangeRate]) VALUES (@Header, @Account, 1, @Amount, 1)",
+                   New Hashtable From {{"@Header", lHeaderID}, {"@Account", oRow(0)}, {"@Amount", oRow(1)}})
+        Next
+        Assert.True(gtypConnection.dbcConnector.ExecSQL(DBStructure.clsJournalDetail.GetSQL_SaveJournalDetailFromDistribution(lHeaderID, gtypConnection)), "" & gtypConnection.dbcConnector.GetErrorException?.Message)
+        Dim dtsLines As DataSet = gtypConnection.dbcConnector.GetDataSet("SELECT [JD].[JournalLineNo], [JD].[GL_AccountID], [JD].[Amount], (SELECT COUNT(*) FROM [FMS_DistributionDetail] AS [DD] WHERE [DD].[JournalLineID] = [JD].[ID]) FROM [FMS_JournalDetail] AS [JD] ORDER BY [JD].[GL_AccountID]")
+        Assert.Equal({"1 11 7 2", "2 12 -7 1"}, dtsLines.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(o) CDec(o)))))
+    End Sub
+
+    <Fact>
     Public Sub NewJob_TakesItsNumberOnAConnectionOfItsOwn_WhileTheJobsTransactionIsOpen()
         Insert("INSERT INTO [Param] ([Param], [Code], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES ('AUTO_NUMBER', 'COMMON_NUMBER', 4, 1, 'MFG_Job', 'JobNumber', 'J')", Nothing)
         Dim swWatch As Stopwatch = Stopwatch.StartNew()
