@@ -3,7 +3,7 @@
 ' named here, and nothing else: masking of literals (N'..', [dbo]., Access #dates#, date literal
 ' forms), splitting of batches without semicolons, and the rewrites of one statement (TOP,
 ' alias = expression in a select list, ISNULL, STRING_AGG, a number written before a word,
-' @@IDENTITY/SCOPE_IDENTITY, @@ROWCOUNT, DATEADD/DATEDIFF/DATEPART parts, YEAR/MONTH/DAY, Now(), RIGHT, CONVERT/CAST
+' @@IDENTITY/SCOPE_IDENTITY, @@ROWCOUNT, the catalog (sys.objects, sys.columns, OBJECT_ID), DATEADD/DATEDIFF/DATEPART parts, YEAR/MONTH/DAY, Now(), RIGHT, CONVERT/CAST
 ' (to dates, DECIMAL(p, s) to text), + beside text, DELETE without FROM, UPDATE/DELETE
 ' .. FROM .. JOIN, (SELECT) UNION (SELECT), CREATE TABLE identity keys, (MAX) and case-insensitive
 ' text; bit and datetime stay, as Mono.Data.Sqlite reads them as Boolean and DateTime). The
@@ -456,6 +456,15 @@ Friend Module SqlRewrites
                               "lower(trim(substr([C].[type], 1, instr([C].[type] || '(', '(') - 1))) COLLATE NOCASE AS data_type, " &
                               "CASE WHEN instr([C].[type], '(') > 0 THEN CAST(substr([C].[type], instr([C].[type], '(') + 1) AS INTEGER) END AS character_maximum_length " &
                               "FROM sqlite_master AS [M] JOIN pragma_table_info([M].[name]) AS [C] WHERE [M].[type] = 'table') AS columns", RX_OPT)
+        ' SQL Server's catalog: sys.objects (tables U, views V and the schema's routines, their object_id
+        ' being their name), sys.columns, and OBJECT_ID(name) of an object that exists.
+        Dim sObjects As String = "(SELECT [name], [name] AS object_id, CASE [type] WHEN 'table' THEN 'U' ELSE 'V' END AS type FROM sqlite_master WHERE [type] IN ('table', 'view') " &
+                                 "UNION ALL SELECT [Name], [Name], [Type] FROM [StandIn_Routine])"
+        sText = Regex.Replace(sText, "\bsys\s*\.\s*objects\b", sObjects & " AS objects", RX_OPT)
+        sText = Regex.Replace(sText, "\bsys\s*\.\s*columns\b", "(SELECT [C].[name] COLLATE NOCASE AS name, [M].[name] COLLATE NOCASE AS object_id FROM sqlite_master AS [M] JOIN pragma_table_info([M].[name]) AS [C] " &
+                                                         "WHERE [M].[type] IN ('table', 'view')) AS columns", RX_OPT)
+        sText = RewriteCalls(sText, "OBJECT_ID", Function(lstArgs) If(lstArgs.Count <> 1, Nothing,
+            "(SELECT [object_id] FROM " & sObjects & " WHERE [name] = replace(replace(replace(" & lstArgs(0) & ", '[', ''), ']', ''), 'dbo.', '') COLLATE NOCASE)"))
         ' SELECT alias = expression: SQLite reads a comparison.
         sText = RewriteSelectAliases(sText)
         ' Last identity value of this connection.

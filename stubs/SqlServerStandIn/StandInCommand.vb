@@ -247,9 +247,11 @@ Public Class StandInCommand
 
     ''' <summary>Keeps a function or procedure of the schema, as written, in the database (StandIn_Routine) and in the connection.</summary>
     Private Sub CreateRoutine(ByVal sName As String, ByVal rtnCreated As SqlRewrites.Routine)
-        Using cmdSqlite As SqliteCommand = InnerCommand("CREATE TABLE IF NOT EXISTS [StandIn_Routine] ([Name] TEXT PRIMARY KEY COLLATE NOCASE, [Definition] TEXT); " &
-                                                        "INSERT OR REPLACE INTO [StandIn_Routine] ([Name], [Definition]) VALUES (@Name, @Definition)")
+        Using cmdSqlite As SqliteCommand = InnerCommand("CREATE TABLE IF NOT EXISTS [StandIn_Routine] ([Name] TEXT PRIMARY KEY COLLATE NOCASE, [Type] TEXT, [Definition] TEXT); " &
+                                                        "INSERT OR REPLACE INTO [StandIn_Routine] ([Name], [Type], [Definition]) VALUES (@Name, @Type, @Definition)")
             cmdSqlite.Parameters.Add(New SqliteParameter("@Name", sName))
+            ' The type as SQL Server's catalog (sys.objects) names it.
+            cmdSqlite.Parameters.Add(New SqliteParameter("@Type", {"FN", "IF", "P"}(rtnCreated.Kind)))
             cmdSqlite.Parameters.Add(New SqliteParameter("@Definition", _sCommandText))
             cmdSqlite.ExecuteNonQuery()
         End Using

@@ -14,7 +14,8 @@ Friend Module StandInFunctions
         If _bRegistered Then Return
         _bRegistered = True
         For Each typFunction As Type In {GetType(FnGetDate), GetType(FnDateAdd), GetType(FnDateDiff), GetType(FnDatePart),
-                                         GetType(FnRight), GetType(FnDate), GetType(FnDateTime), GetType(FnServerProperty), GetType(FnLike)}
+                                         GetType(FnRight), GetType(FnDate), GetType(FnDateTime), GetType(FnServerProperty), GetType(FnLike),
+                                         GetType(FnSysDateTimeOffset), GetType(FnNewID), GetType(FnDataLength)}
             SqliteFunction.RegisterFunction(typFunction)
         Next
     End Sub
@@ -61,6 +62,34 @@ Friend Module StandInFunctions
         Inherits StandInFunction
         Protected Overrides Function Compute(args() As Object) As Object
             Return SqlRewrites.DateText(DateTime.Now)
+        End Function
+    End Class
+
+    ''' <summary>SYSDATETIMEOFFSET(): the local time; a datetime column keeps it without its offset, as in SQL Server.</summary>
+    <SqliteFunction(Name:="SYSDATETIMEOFFSET", Arguments:=0, FuncType:=FunctionType.Scalar)>
+    Public Class FnSysDateTimeOffset
+        Inherits StandInFunction
+        Protected Overrides Function Compute(args() As Object) As Object
+            Return SqlRewrites.DateText(DateTime.Now)
+        End Function
+    End Class
+
+    <SqliteFunction(Name:="NEWID", Arguments:=0, FuncType:=FunctionType.Scalar)>
+    Public Class FnNewID
+        Inherits StandInFunction
+        Protected Overrides Function Compute(args() As Object) As Object
+            Return Guid.NewGuid().ToString().ToUpperInvariant()
+        End Function
+    End Class
+
+    ''' <summary>DATALENGTH(x): the bytes of a binary value, or of a text as nvarchar (two a character).</summary>
+    <SqliteFunction(Name:="DATALENGTH", Arguments:=1, FuncType:=FunctionType.Scalar)>
+    Public Class FnDataLength
+        Inherits StandInFunction
+        Protected Overrides Function Compute(args() As Object) As Object
+            If args(0) Is DBNull.Value Then Return DBNull.Value
+            If TypeOf args(0) Is Byte() Then Return CLng(CType(args(0), Byte()).Length)
+            Return CLng(Convert.ToString(args(0), CultureInfo.InvariantCulture).Length * 2)
         End Function
     End Class
 

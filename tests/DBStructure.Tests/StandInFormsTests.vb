@@ -219,6 +219,28 @@ Public Class StandInFormsTests
     End Sub
 
     <Fact>
+    Public Sub SyncConfig_TakesTheServersTime_ChecksItsColumnsInTheCatalog_AndItsProcessesGetAGuidEach()
+        Dim typConfig As New DBStructure.cls_SyncConfig With {.FullClassName = "Param.SYNC_DIRECTION", .GUID = Guid.NewGuid(), .LastPostSyncID = 0, .LastGetSyncID = 0,
+                                                              .SyncColumns = New List(Of String) From {"Code", "Description", "Colour"}}
+        Assert.True(DBStructure.clsSyncConfig.InsertSyncConfig(typConfig, gtypConnection), gchlHandler.GetMessageHistory())
+        Dim dteSaved As Date = CDate(gtypConnection.dbcConnector.GetDataSet("SELECT [UpdateDateTimeOffset] FROM [SyncConfig]").Tables(0).Rows(0)(0))
+        Assert.True(Math.Abs((dteSaved - Now).TotalMinutes) < 1, dteSaved.ToString)
+
+        ' The Param table has a code and a description, but no colour.
+        Dim typResult = New DBStructure.clsSync().CheckSQLColumnsExists(gtypConnection, typConfig)
+        Assert.False(typResult.IsSuccessful)
+        Assert.Equal("DB table : Param does not have a column named : Colour" & vbCrLf, typResult.Message)
+        Assert.True(DBStructure.clsMELNEREX_View.ViewExists_InDB("StockOrderBatch", gtypConnection))
+        Assert.False(DBStructure.clsMELNEREX_View.ViewExists_InDB("Param", gtypConnection))
+
+        For iSequence As Integer = 1 To 2
+            Assert.True(DBStructure.clsSyncConfigProcess.InsertSyncConfigProcess(New DBStructure.cls_SyncConfigProcess With {.SyncConfigId = typConfig.ID, .SequenceNo = iSequence, .FullMethodName = "DBStructure.clsSync.CheckSQLColumnsExists"}, gtypConnection))
+        Next
+        Dim lstGuids As List(Of Guid) = gtypConnection.dbcConnector.GetDataSet("SELECT [GUID] FROM [SyncConfigProcess]").Tables(0).Rows.Cast(Of DataRow).Select(Function(r) Guid.Parse(r(0).ToString)).ToList
+        Assert.Equal(2, lstGuids.Distinct.Count)
+    End Sub
+
+    <Fact>
     Public Sub NewJob_TakesItsNumberOnAConnectionOfItsOwn_WhileTheJobsTransactionIsOpen()
         Insert("INSERT INTO [Param] ([Param], [Code], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES ('AUTO_NUMBER', 'COMMON_NUMBER', 4, 1, 'MFG_Job', 'JobNumber', 'J')", Nothing)
         Dim swWatch As Stopwatch = Stopwatch.StartNew()
