@@ -12563,3 +12563,78 @@ ELSE
     WHERE [WMS_ProdWHBatchBin].[BinLocationID] <> -99
 UPDATE [CustomerOrder] SET [WasPicked] = 1, [PickedByUserID] = @UserID, [LastUpdated] = GETDATE() WHERE [ID] = @CustomerOrderID
 GO
+
+-- ---------------------------------------------------------------- A stock order received on a handheld (the server's queue, clsServerQueue.ProcessReceipt)
+-- A stock order's outstanding stock (each line's SOHQtyOrdered less its SOHQtyReceived) stands on
+-- order in [WMS_ProdWH].[OnOrderQty] of its principal and warehouse while the order waits as the
+-- handheld booked it (STOCK_ORDER_STATUS 4, which the queue sets before ReApplyStockOrderOnOrder).
+-- Quantities in stock units are the line's unit times its [ProdAltUOM].[ConversionQty].
+
+-- The order's stock put on order from its lines as they now stand.
+CREATE PROCEDURE [dbo].[ReApplyStockOrderOnOrder] @StockOrderID bigint
+AS
+UPDATE [WMS_ProdWH] SET [OnOrderQty] = [OnOrderQty] + [Lines].[SOHQuantity]
+FROM [WMS_ProdWH] INNER JOIN (
+    SELECT SUM(CASE WHEN [SOL].[SOHQtyOrdered] > [SOL].[SOHQtyReceived] THEN [SOL].[SOHQtyOrdered] - [SOL].[SOHQtyReceived] ELSE 0 END) AS [SOHQuantity],
+           [SOL].[ProductID], [SO].[PrincipalID], [SO].[WarehouseID]
+    FROM [StockOrderLine] AS [SOL] INNER JOIN [StockOrder] AS [SO] ON [SO].[ID] = [SOL].[StockOrderID]
+    WHERE [SOL].[StockOrderID] = @StockOrderID AND [SOL].[ProductID] > 0
+    GROUP BY [SOL].[ProductID], [SO].[PrincipalID], [SO].[WarehouseID]) AS [Lines]
+ON [Lines].[ProductID] = [WMS_ProdWH].[ProductID] AND [Lines].[PrincipalID] = [WMS_ProdWH].[PrincipalID] AND [Lines].[WarehouseID] = [WMS_ProdWH].[WarehouseID]
+GO
+
+-- Before the order's receipt is saved again from the handheld's lines (its batch lines deleted
+-- next): its stock on order taken off, when it stood on order, and its lines' received
+-- quantities back to none.
+CREATE PROCEDURE [dbo].[RollbackStockOrder] @StockOrderID bigint
+AS
+IF EXISTS (SELECT 1 FROM [StockOrder] INNER JOIN [Param] ON [Param].[ID] = [StockOrder].[StatusID]
+           WHERE [StockOrder].[ID] = @StockOrderID AND [Param].[Param] = 'STOCK_ORDER_STATUS' AND [Param].[NumField1] = 4)
+    UPDATE [WMS_ProdWH] SET [OnOrderQty] = [OnOrderQty] - [Lines].[SOHQuantity]
+    FROM [WMS_ProdWH] INNER JOIN (
+        SELECT SUM(CASE WHEN [SOL].[SOHQtyOrdered] > [SOL].[SOHQtyReceived] THEN [SOL].[SOHQtyOrdered] - [SOL].[SOHQtyReceived] ELSE 0 END) AS [SOHQuantity],
+               [SOL].[ProductID], [SO].[PrincipalID], [SO].[WarehouseID]
+        FROM [StockOrderLine] AS [SOL] INNER JOIN [StockOrder] AS [SO] ON [SO].[ID] = [SOL].[StockOrderID]
+        WHERE [SOL].[StockOrderID] = @StockOrderID AND [SOL].[ProductID] > 0
+        GROUP BY [SOL].[ProductID], [SO].[PrincipalID], [SO].[WarehouseID]) AS [Lines]
+    ON [Lines].[ProductID] = [WMS_ProdWH].[ProductID] AND [Lines].[PrincipalID] = [WMS_ProdWH].[PrincipalID] AND [Lines].[WarehouseID] = [WMS_ProdWH].[WarehouseID]
+UPDATE [StockOrderLine] SET [QtyReceived] = 0, [SOHQtyReceived] = 0 WHERE [StockOrderID] = @StockOrderID
+GO
+
+-- One received batch line of the order, in the arguments' order (clsServerQueue): quantities in
+-- the unit @UOMID ([ProdAltUOM]) and in stock units, its bin, batch, grade, dates and stock note
+-- (the text @StockNotes when no @StockNotesID is given); the order line it belongs to (with no
+-- @StockOrderLineID, the order's line of that product and unit, or a new one ordering
+-- @QtyOrdered) adds it to its received quantities. @IsNew and @PDAStockOrderBatchDetailID are
+-- not used: no caller says what they change.
+CREATE PROCEDURE [dbo].[SaveStockorderBinLine] @StockOrderID bigint, @StockOrderLineID bigint, @ProductID bigint, @SerialBatch nvarchar(255), @QtyReceived decimal(18,6),
+    @UOMID bigint, @GradeID bigint, @UseByDate datetime, @MfgDate datetime, @BinLocationID bigint, @ScannedFlag int, @IsNew int, @QtyOrdered decimal(18,6),
+    @PDAStockOrderBatchDetailID bigint = 0, @StockNotesID bigint = 0, @StockNotes nvarchar(max) = NULL
+AS
+DECLARE @Conversion float
+SET @Conversion = ISNULL((SELECT [ConversionQty] FROM [ProdAltUOM] WHERE [ID] = @UOMID AND [ConversionQty] <> 0), 1)
+IF ISNULL(@StockOrderLineID, 0) = 0
+    SELECT @StockOrderLineID = MIN([ID]) FROM [StockOrderLine] WHERE [StockOrderID] = @StockOrderID AND [ProductID] = @ProductID AND [ProductUOMID] = ISNULL(@UOMID, 0)
+IF ISNULL(@StockOrderLineID, 0) = 0
+BEGIN
+    INSERT INTO [StockOrderLine] ([StockOrderID], [ProductID], [ProductUOMID], [QtyOrdered], [SOHQtyOrdered], [LineNumber])
+    VALUES (@StockOrderID, @ProductID, ISNULL(@UOMID, 0), ISNULL(@QtyOrdered, 0), ISNULL(@QtyOrdered, 0) * @Conversion,
+            CAST((SELECT COUNT(*) + 1 FROM [StockOrderLine] WHERE [StockOrderID] = @StockOrderID) AS nvarchar(20)))
+    SET @StockOrderLineID = SCOPE_IDENTITY()
+END
+IF ISNULL(@StockNotesID, 0) = 0 AND ISNULL(@StockNotes, '') <> ''
+BEGIN
+    SELECT @StockNotesID = MIN([ID]) FROM [WMS_StockNotes] WHERE [Notes] = @StockNotes
+    IF @StockNotesID IS NULL
+    BEGIN
+        INSERT INTO [WMS_StockNotes] ([Notes]) VALUES (@StockNotes)
+        SET @StockNotesID = SCOPE_IDENTITY()
+    END
+END
+INSERT INTO [StockOrderBatchDetail] ([StockOrderID], [StockOrderLineID], [QtyOrdered], [SOHQtyOrdered], [QtyReceived], [SOHQtyReceived], [PDAQtyReceived], [UseByDate], [MfgDate],
+    [SerialBatch], [GradeID], [BinLocationID], [ScannedFlag], [StockNotesID])
+VALUES (@StockOrderID, @StockOrderLineID, ISNULL(@QtyOrdered, 0), ISNULL(@QtyOrdered, 0) * @Conversion, ISNULL(@QtyReceived, 0), ISNULL(@QtyReceived, 0) * @Conversion,
+    ISNULL(@QtyReceived, 0), @UseByDate, @MfgDate, ISNULL(@SerialBatch, ''), ISNULL(@GradeID, 0), ISNULL(@BinLocationID, 0), ISNULL(@ScannedFlag, 0), ISNULL(@StockNotesID, 0))
+UPDATE [StockOrderLine] SET [QtyReceived] = [QtyReceived] + ISNULL(@QtyReceived, 0), [SOHQtyReceived] = [SOHQtyReceived] + ISNULL(@QtyReceived, 0) * @Conversion
+WHERE [ID] = @StockOrderLineID
+GO

@@ -241,6 +241,33 @@ Public Class StandInFormsTests
     End Sub
 
     <Fact>
+    Public Sub StockOrderBookedOnAHandheld_IsMadeWithItsLine_AndItsStockPutOnOrder()
+        Assert.True(gsecSecurity.Login("admin", "admin", False))
+        Dim lPrincipalID As Long = Insert("INSERT INTO [WMS_Principal] ([CustomerID]) VALUES (0)", Nothing)
+        Dim lWarehouseID As Long = Insert("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES ('WH1', 'WH1')", Nothing)
+        Dim lBinID As Long = Insert("INSERT INTO [WMS_BinLocation] ([Code], [Description], [WarehouseID]) VALUES ('R-01', 'R-01', @WarehouseID)", New Hashtable From {{"@WarehouseID", lWarehouseID}})
+        Dim lProductID As Long = Insert("INSERT INTO [Product] ([Code], [ShortDescription], [LongDescription]) VALUES ('NUT', 'NUT', 'NUT')", Nothing)
+        Assert.True(DBStructure.clsProductWarehouse.InsertWMS_ProdWH(gtypConnection, New cls_WMS_ProdWH With {.ProductID = lProductID, .WarehouseID = lWarehouseID, .PrincipalID = lPrincipalID, .Active = YesNoType.Yes}))
+
+        ' A new order booked on a handheld (its own number 9001): ten of a batch expected in the receipt bin, none received yet.
+        Dim htValues As New Hashtable From {{"@PrincipalID", lPrincipalID}, {"@WarehouseID", lWarehouseID}, {"@ProductID", lProductID}, {"@BinID", lBinID},
+                                            {"@Type", CInt(eServerQueueReferenceType.Receipt)}, {"@Action", CInt(eServerQueueAction.ReceiptNew)}, {"@UserID", gchlHandler.UserID}}
+        Insert("INSERT INTO [ServerStockOrderReceipt] ([StockOrderID], [PrincipalID], [WarehouseID], [IsNew], [Reference], [CustomerReference], [Instructions], [DeliveryDocketNo]) " &
+               "VALUES (9001, @PrincipalID, @WarehouseID, 1, 'Booked', '', '', '')", htValues)
+        Insert("INSERT INTO [ServerStockOrderReceiptBatches] ([StockOrderID], [StockOrderLineID], [ProductID], [SerialBatch], [QtyOrdered], [QtyReceived], [BinLocationID], [ScannedFlag]) " &
+               "VALUES (9001, 0, @ProductID, 'B1', 10, 0, @BinID, 1)", htValues)
+        Insert("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [UserID]) VALUES (@Type, 9001, @Action, GETDATE(), @UserID)", htValues)
+        DBStructure.clsServerQueue.ProcessQueue(gtypConnection, Nothing, True)
+
+        Dim fnRows As Func(Of String, String()) = Function(sSQL) gtypConnection.dbcConnector.GetDataSet(sSQL).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(o) If(TypeOf o Is String, o, CDec(o))))).ToArray
+        Assert.Equal(New String() {}, fnRows("SELECT [LastError] FROM [ServerQueue]"))
+        Assert.Equal({DBStructure.clsParamVar.GetID(gtypConnection, "STOCK_ORDER_STATUS", eStockOrderStatus.Transferred) & " Booked"}, fnRows("SELECT [StatusID], [Reference] FROM [StockOrder]"))
+        Assert.Equal({"10 10 0 0"}, fnRows("SELECT [QtyOrdered], [SOHQtyOrdered], [QtyReceived], [SOHQtyReceived] FROM [StockOrderLine]"))
+        Assert.Equal({"10 0 B1 " & lBinID}, fnRows("SELECT [QtyOrdered], [QtyReceived], [SerialBatch], [BinLocationID] FROM [StockOrderBatchDetail] WHERE [StockOrderLineID] = (SELECT [ID] FROM [StockOrderLine])"))
+        Assert.Equal({"10"}, fnRows("SELECT [OnOrderQty] FROM [WMS_ProdWH]"))
+    End Sub
+
+    <Fact>
     Public Sub NewJob_TakesItsNumberOnAConnectionOfItsOwn_WhileTheJobsTransactionIsOpen()
         Insert("INSERT INTO [Param] ([Param], [Code], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES ('AUTO_NUMBER', 'COMMON_NUMBER', 4, 1, 'MFG_Job', 'JobNumber', 'J')", Nothing)
         Dim swWatch As Stopwatch = Stopwatch.StartNew()
