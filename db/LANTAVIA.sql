@@ -12638,3 +12638,51 @@ VALUES (@StockOrderID, @StockOrderLineID, ISNULL(@QtyOrdered, 0), ISNULL(@QtyOrd
 UPDATE [StockOrderLine] SET [QtyReceived] = [QtyReceived] + ISNULL(@QtyReceived, 0), [SOHQtyReceived] = [SOHQtyReceived] + ISNULL(@QtyReceived, 0) * @Conversion
 WHERE [ID] = @StockOrderLineID
 GO
+
+-- ---------------------------------------------------------------- Put-away (clsPutAway)
+-- The bins a product can be put away to in a warehouse: the warehouse's active bins of no
+-- principal or of @PrincipalID, with the code and description in @LanguageID, the codes of the
+-- products that have stock in each (LocationProducts, '' for an empty bin), the best ranking of
+-- the product's bin ranges ([WMS_ProdWHBinRange], codes from its first to its last bin) that hold
+-- the bin (bins in none after them) and the bin's access rating. The caller orders them by
+-- RangeRanking, AccessRating and BinLocationCode. @Option (callers always pass 1) is not used: no
+-- caller says what it changes.
+CREATE FUNCTION [dbo].[GetProductPutAwayBins] (@ProductID bigint, @WarehouseID bigint, @PrincipalID bigint, @Option int, @LanguageID bigint)
+RETURNS TABLE
+AS
+RETURN (
+    SELECT [B].[ID] AS [BinLocationID], ISNULL([ML].[Code], [B].[Code]) AS [BinLocationCode], ISNULL([ML].[Description], [B].[Description]) AS [BinLocationDesc],
+        ISNULL((SELECT STRING_AGG([Code], ',') FROM (SELECT DISTINCT [P].[Code] FROM [WMS_ProdWHBatchBin] AS [BB] INNER JOIN [Product] AS [P] ON [P].[ID] = [BB].[ProductID]
+                                                   WHERE [BB].[BinLocationID] = [B].[ID] AND [BB].[SOHQty] <> 0) AS [Located]), '') AS [LocationProducts],
+        ISNULL((SELECT MIN([R].[Ranking]) FROM [WMS_ProdWHBinRange] AS [R] INNER JOIN [WMS_ProdWH] AS [PW] ON [PW].[ID] = [R].[ProductWarehouseID]
+                INNER JOIN [WMS_BinLocation] AS [RF] ON [RF].[ID] = [R].[BinLocationFromID] INNER JOIN [WMS_BinLocation] AS [RT] ON [RT].[ID] = [R].[BinLocationToID]
+                WHERE [PW].[ProductID] = @ProductID AND [PW].[WarehouseID] = @WarehouseID AND [PW].[PrincipalID] = @PrincipalID
+                  AND [B].[Code] >= [RF].[Code] AND [B].[Code] <= [RT].[Code]), 2147483647) AS [RangeRanking],
+        ISNULL([AR].[NumField1], 0) AS [AccessRating], [B].[StorageType]
+    FROM [WMS_BinLocation] AS [B]
+    LEFT JOIN [WMS_BinLocation_ML] AS [ML] ON [ML].[WMS_BinLocationID] = [B].[ID] AND [ML].[LanguageID] = @LanguageID
+    LEFT JOIN [Param] AS [AR] ON [AR].[ID] = [B].[AccessRatingID]
+    WHERE [B].[WarehouseID] = @WarehouseID AND [B].[Active] <> 0 AND ([B].[PrincipalID] = 0 OR [B].[PrincipalID] = @PrincipalID)
+)
+GO
+
+-- The same bins less those already used: bins holding stock, and the bins of @ExcludeBins (IDs
+-- separated by commas), the filters the caller applies itself when the database lacks this one.
+CREATE FUNCTION [dbo].[GetProductPutAwayBins_ExcludeUsed] (@ProductID bigint, @WarehouseID bigint, @PrincipalID bigint, @Option int, @ExcludeBins nvarchar(max), @LanguageID bigint)
+RETURNS TABLE
+AS
+RETURN (
+    SELECT * FROM [dbo].[GetProductPutAwayBins](@ProductID, @WarehouseID, @PrincipalID, @Option, @LanguageID) AS [Bins]
+    WHERE [LocationProducts] = '' AND ',' + ISNULL(@ExcludeBins, '') + ',' NOT LIKE '%,' + CAST([BinLocationID] AS nvarchar(20)) + ',%'
+)
+GO
+
+-- The bins a whole package can be put away to: the warehouse's bins as for a product, ranked by
+-- no product's ranges.
+CREATE FUNCTION [dbo].[GetPackagePutAwayBins] (@PackageID bigint, @WarehouseID bigint, @PrincipalID bigint, @Option int, @LanguageID bigint)
+RETURNS TABLE
+AS
+RETURN (
+    SELECT * FROM [dbo].[GetProductPutAwayBins](0, @WarehouseID, @PrincipalID, @Option, @LanguageID) AS [Bins]
+)
+GO
