@@ -258,6 +258,36 @@ Public Class StandInCommand
         _conConnection.Functions(sName) = rtnCreated
     End Sub
 
+    ''' <summary>An SQLite command on the SQLite connection that commands run on, in the current transaction.</summary>
+    Private Function InnerCommand(ByVal sSQL As String) As SqliteCommand
+        Dim cmdSqlite As New SqliteCommand(sSQL, _conConnection.InnerConnection)
+        Dim trnCurrent As StandInTransaction = If(_trnTransaction, _conConnection.CurrentTransaction)
+        If trnCurrent IsNot Nothing AndAlso trnCurrent.InnerTransaction IsNot Nothing Then cmdSqlite.Transaction = trnCurrent.InnerTransaction
+        Return cmdSqlite
+    End Function
+
+    ''' <summary>
+    ''' INSERT INTO t SELECT/VALUES .. without a column list: SQL Server fills the columns after t's
+    ''' identity column, SQLite every column; the statement gets the list of t's other columns.
+    ''' </summary>
+    Private Function InsertColumnList(ByVal sUnit As String, ByVal mskSQL As SqlRewrites.MaskedSql) As String
+        Dim mtcInsert As Match = Regex.Match(sUnit, "^\s*INSERT\s+(?:INTO\s+)?(\x02\d+\x02|\[[^\]]+\]|\w+)\s*(?=SELECT\b|VALUES\b|\(\s*SELECT\b)", RegexOptions.IgnoreCase)
+        If Not mtcInsert.Success Then Return sUnit
+        Dim lstColumns As New List(Of String)
+        Dim bIdentity As Boolean = False
+        Using cmdColumns As SqliteCommand = InnerCommand("SELECT [name], [pk] = 1 AND EXISTS (SELECT 1 FROM sqlite_master WHERE [name] = @Table COLLATE NOCASE AND instr(upper([sql]), 'AUTOINCREMENT') > 0) " &
+                                                         "FROM pragma_table_info(@Table) ORDER BY [cid]")
+            cmdColumns.Parameters.Add(New SqliteParameter("@Table", SqlRewrites.PlainName(mtcInsert.Groups(1).Value, mskSQL)))
+            Using rdrColumns As SqliteDataReader = cmdColumns.ExecuteReader()
+                Do While rdrColumns.Read()
+                    If Convert.ToInt64(rdrColumns.GetValue(1)) = 1 Then bIdentity = True Else lstColumns.Add(SqlRewrites.NameMark(mskSQL, rdrColumns.GetString(0)))
+                Loop
+            End Using
+        End Using
+        If Not bIdentity Then Return sUnit
+        Return sUnit.Substring(0, mtcInsert.Length) & " (" & String.Join(", ", lstColumns) & ") " & sUnit.Substring(mtcInsert.Length)
+    End Function
+
     ''' <summary>
     ''' EXEC name [@parameter =] value [OUTPUT], ..: runs the procedure's statements with its
     ''' parameters bound (by position or by name; a parameter not given takes its default, else
@@ -375,36 +405,6 @@ Public Class StandInCommand
         End Using
 
         Return dtResult
-    End Function
-
-    ''' <summary>An SQLite command on the SQLite connection that commands run on, in the current transaction.</summary>
-    Private Function InnerCommand(ByVal sSQL As String) As SqliteCommand
-        Dim cmdSqlite As New SqliteCommand(sSQL, _conConnection.InnerConnection)
-        Dim trnCurrent As StandInTransaction = If(_trnTransaction, _conConnection.CurrentTransaction)
-        If trnCurrent IsNot Nothing AndAlso trnCurrent.InnerTransaction IsNot Nothing Then cmdSqlite.Transaction = trnCurrent.InnerTransaction
-        Return cmdSqlite
-    End Function
-
-    ''' <summary>
-    ''' INSERT INTO t SELECT/VALUES .. without a column list: SQL Server fills the columns after t's
-    ''' identity column, SQLite every column; the statement gets the list of t's other columns.
-    ''' </summary>
-    Private Function InsertColumnList(ByVal sUnit As String, ByVal mskSQL As SqlRewrites.MaskedSql) As String
-        Dim mtcInsert As Match = Regex.Match(sUnit, "^\s*INSERT\s+(?:INTO\s+)?(\x02\d+\x02|\[[^\]]+\]|\w+)\s*(?=SELECT\b|VALUES\b|\(\s*SELECT\b)", RegexOptions.IgnoreCase)
-        If Not mtcInsert.Success Then Return sUnit
-        Dim lstColumns As New List(Of String)
-        Dim bIdentity As Boolean = False
-        Using cmdColumns As SqliteCommand = InnerCommand("SELECT [name], [pk] = 1 AND EXISTS (SELECT 1 FROM sqlite_master WHERE [name] = @Table COLLATE NOCASE AND instr(upper([sql]), 'AUTOINCREMENT') > 0) " &
-                                                         "FROM pragma_table_info(@Table) ORDER BY [cid]")
-            cmdColumns.Parameters.Add(New SqliteParameter("@Table", SqlRewrites.PlainName(mtcInsert.Groups(1).Value, mskSQL)))
-            Using rdrColumns As SqliteDataReader = cmdColumns.ExecuteReader()
-                Do While rdrColumns.Read()
-                    If Convert.ToInt64(rdrColumns.GetValue(1)) = 1 Then bIdentity = True Else lstColumns.Add(SqlRewrites.NameMark(mskSQL, rdrColumns.GetString(0)))
-                Loop
-            End Using
-        End Using
-        If Not bIdentity Then Return sUnit
-        Return sUnit.Substring(0, mtcInsert.Length) & " (" & String.Join(", ", lstColumns) & ") " & sUnit.Substring(mtcInsert.Length)
     End Function
 
     ''' <summary>
