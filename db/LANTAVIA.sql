@@ -12686,3 +12686,14 @@ RETURN (
     SELECT * FROM [dbo].[GetProductPutAwayBins](0, @WarehouseID, @PrincipalID, @Option, @LanguageID) AS [Bins]
 )
 GO
+
+-- ---------------------------------------------------------------- SMS of a manifest line (clsSendSMS_MessageMedia.PostProcess)
+-- The SMS status of a manifest line (MANIFEST_SMS_STATUS, NumField1 1 and 2 sent, 0 and 3 failed,
+-- for manifest and transport SMS): the line of its manifest that the SMS log's second document names.
+ALTER TABLE [TMS_ManifestLine] ADD [SMSStatusID] bigint NOT NULL DEFAULT 0
+GO
+
+CREATE PROCEDURE [dbo].[UpdateManifestLineSMSStatus] @ManifestID bigint, @ManifestLineID bigint, @SMSStatusID bigint
+AS
+UPDATE [TMS_ManifestLine] SET [SMSStatusID] = @SMSStatusID WHERE [ID] = @ManifestLineID AND [ManifestID] = @ManifestID
+GO

@@ -268,6 +268,21 @@ Public Class StandInFormsTests
     End Sub
 
     <Fact>
+    Public Sub SMSSentForAManifestLine_MarksThatLineSent()
+        Dim sParam As String = "INSERT INTO [Param] ([Param], [Code], [NumField1]) VALUES (@Param, @Code, @Value)"
+        Dim lManifestType As Long = Insert(sParam, New Hashtable From {{"@Param", "EXPORT_MAILING_TYPE"}, {"@Code", "MANIFEST"}, {"@Value", CInt(EnumEmailAndExportType.Manifest)}})
+        Insert(sParam, New Hashtable From {{"@Param", "MANIFEST_SMS_STATUS"}, {"@Code", "FAILED"}, {"@Value", 0}})
+        Dim lSentID As Long = Insert(sParam, New Hashtable From {{"@Param", "MANIFEST_SMS_STATUS"}, {"@Code", "SENT"}, {"@Value", 1}})
+        Dim lManifestID As Long = Insert("INSERT INTO [TMS_Manifest] ([StatusID]) VALUES (0)", Nothing)
+        Dim lLineIDs As Long() = {1, 2}.Select(Function(i) Insert("INSERT INTO [TMS_ManifestLine] ([ManifestID]) VALUES (@ManifestID)", New Hashtable From {{"@ManifestID", lManifestID}})).ToArray
+        Dim lLogID As Long = Insert("INSERT INTO [SMSLog] ([DocumentTypeID], [DocumentID], [DocumentID_2]) VALUES (@Type, @ManifestID, @LineID)",
+                                    New Hashtable From {{"@Type", lManifestType}, {"@ManifestID", lManifestID}, {"@LineID", lLineIDs(1)}})
+
+        Call New DBStructure.clsSendSMS_MessageMedia().PostProcess(True, lLogID, Nothing, "", gtypConnection)
+        Assert.Equal({0L, lSentID}, gtypConnection.dbcConnector.GetDataSet("SELECT [SMSStatusID] FROM [TMS_ManifestLine] ORDER BY [ID]").Tables(0).Rows.Cast(Of DataRow).Select(Function(r) CLng(r(0))))
+    End Sub
+
+    <Fact>
     Public Sub NewJob_TakesItsNumberOnAConnectionOfItsOwn_WhileTheJobsTransactionIsOpen()
         Insert("INSERT INTO [Param] ([Param], [Code], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES ('AUTO_NUMBER', 'COMMON_NUMBER', 4, 1, 'MFG_Job', 'JobNumber', 'J')", Nothing)
         Dim swWatch As Stopwatch = Stopwatch.StartNew()
