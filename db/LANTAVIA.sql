@@ -3122,6 +3122,8 @@ INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTO
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_PHYSICAL_STATUS', '19', 'Allocated', 19)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_PHYSICAL_STATUS', '20', 'Partially allocated', 20)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_PHYSICAL_STATUS', '21', 'Import deferred', 21)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_PHYSICAL_STATUS', '22', 'Picking', 22)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_PHYSICAL_STATUS', '23', 'Awaiting picking', 23)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_PHYSICAL_STATUS', '24', 'Awaiting transfer', 24)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_PHYSICAL_STATUS', '26', 'Picked auto complete', 26)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_PHYSICAL_STATUS', '29', 'Completed', 29)
@@ -12696,4 +12698,156 @@ GO
 CREATE PROCEDURE [dbo].[UpdateManifestLineSMSStatus] @ManifestID bigint, @ManifestLineID bigint, @SMSStatusID bigint
 AS
 UPDATE [TMS_ManifestLine] SET [SMSStatusID] = @SMSStatusID WHERE [ID] = @ManifestLineID AND [ManifestID] = @ManifestID
+GO
+
+-- ---------------------------------------------------------------- A bulk pick slip picked on a handheld (the server's queue, clsServerQueue.ProcessCustomerOrderBulkPick)
+-- The slip's orders are those of [CustomerOrder].[BulkPickSlipID] not cancelled
+-- (CUSTOMER_ORDER_PHYSICAL_STATUS 8): each is rolled back, picked and committed as one order is.
+-- The handheld's pick lines stand for the product (of one destination, a receiver, when it is
+-- given) across the slip's orders; the staged pick lines name it.
+ALTER TABLE [ServerCustomerOrderBulkPickBatches] ADD [DestinationID] bigint NULL DEFAULT 0
+GO
+
+CREATE PROCEDURE [dbo].[RollbackCustOrderBulkSlip] @BulkPickSlipID bigint
+AS
+DECLARE @CustomerOrderID bigint
+DECLARE SlipOrders CURSOR LOCAL FOR
+    SELECT [ID] FROM [CustomerOrder] WHERE [BulkPickSlipID] = @BulkPickSlipID
+        AND [OperationalStatusID] NOT IN (SELECT [ID] FROM [Param] WHERE [Param] = 'CUSTOMER_ORDER_PHYSICAL_STATUS' AND [NumField1] = 8) ORDER BY [ID]
+OPEN SlipOrders
+FETCH NEXT FROM SlipOrders INTO @CustomerOrderID
+WHILE @@FETCH_STATUS = 0
+BEGIN
+    EXEC [dbo].[RollbackCustOrder] @CustomerOrderID
+    FETCH NEXT FROM SlipOrders INTO @CustomerOrderID
+END
+CLOSE SlipOrders
+DEALLOCATE SlipOrders
+GO
+
+CREATE PROCEDURE [dbo].[PickBulkCustOrder] @BulkPickSlipID bigint, @UserID bigint
+AS
+DECLARE @CustomerOrderID bigint
+DECLARE SlipOrders CURSOR LOCAL FOR
+    SELECT [ID] FROM [CustomerOrder] WHERE [BulkPickSlipID] = @BulkPickSlipID
+        AND [OperationalStatusID] NOT IN (SELECT [ID] FROM [Param] WHERE [Param] = 'CUSTOMER_ORDER_PHYSICAL_STATUS' AND [NumField1] = 8) ORDER BY [ID]
+OPEN SlipOrders
+FETCH NEXT FROM SlipOrders INTO @CustomerOrderID
+WHILE @@FETCH_STATUS = 0
+BEGIN
+    EXEC [dbo].[PickCustOrder] @CustomerOrderID, @UserID
+    FETCH NEXT FROM SlipOrders INTO @CustomerOrderID
+END
+CLOSE SlipOrders
+DEALLOCATE SlipOrders
+GO
+
+CREATE PROCEDURE [dbo].[UpdateBulkCustOrdCommitments] @BulkPickSlipID bigint
+AS
+DECLARE @CustomerOrderID bigint
+DECLARE SlipOrders CURSOR LOCAL FOR
+    SELECT [ID] FROM [CustomerOrder] WHERE [BulkPickSlipID] = @BulkPickSlipID
+        AND [OperationalStatusID] NOT IN (SELECT [ID] FROM [Param] WHERE [Param] = 'CUSTOMER_ORDER_PHYSICAL_STATUS' AND [NumField1] = 8) ORDER BY [ID]
+OPEN SlipOrders
+FETCH NEXT FROM SlipOrders INTO @CustomerOrderID
+WHILE @@FETCH_STATUS = 0
+BEGIN
+    EXEC [dbo].[UpdateCustOrdCommitments] @CustomerOrderID
+    FETCH NEXT FROM SlipOrders INTO @CustomerOrderID
+END
+CLOSE SlipOrders
+DEALLOCATE SlipOrders
+GO
+
+-- One pick line of the slip: @QtyShipped (@QtyPicked) of the batch in @BinLocationID, in the unit
+-- @ProductUOMID, shared over the slip orders' lines of the product (and unit, and destination)
+-- that still want some, in order of the orders and their lines, each up to what it still wants;
+-- each share a pick batch line (no quantity ordered) of its order line, which ships it.
+CREATE PROCEDURE [dbo].[SaveCustOrdBulkPickBatchLine] @BulkPickSlipID bigint, @QtyShipped decimal(18,6), @QtyPicked decimal(18,6), @PickedFlag int, @BinLocationID bigint,
+    @ProductID bigint, @ProductUOMID bigint, @SerialBatch nvarchar(255), @GradeID bigint, @UseByDate datetime, @MfgDate datetime, @PackageID bigint, @DestinationID bigint
+AS
+DECLARE @Conversion float
+DECLARE @BatchBinID bigint
+DECLARE @BatchID bigint
+DECLARE @CustomerOrderID bigint
+DECLARE @CustomerOrderLineID bigint
+DECLARE @Wanted decimal(18,6)
+DECLARE @Shipped decimal(18,6)
+DECLARE @Picked decimal(18,6)
+DECLARE @LineShipped decimal(18,6)
+DECLARE @LinePicked decimal(18,6)
+SET @Conversion = ISNULL((SELECT [ConversionQty] FROM [ProdAltUOM] WHERE [ID] = @ProductUOMID AND [ConversionQty] <> 0), 1)
+SELECT @BatchBinID = MIN([Bin].[ID]) FROM [WMS_ProdWHBatchBin] AS [Bin] INNER JOIN [CustomerOrderBulkSlip] AS [Slip] ON [Slip].[ID] = @BulkPickSlipID
+WHERE [Bin].[WarehouseID] = [Slip].[WarehouseID] AND (ISNULL([Slip].[PrincipalID], 0) = 0 OR [Bin].[PrincipalID] = [Slip].[PrincipalID]) AND [Bin].[ProductID] = @ProductID
+    AND [Bin].[BinLocationID] = @BinLocationID AND [Bin].[Serial_Batch] = ISNULL(@SerialBatch, '') AND [Bin].[GradeID] = ISNULL(@GradeID, 0)
+    AND ([Bin].[UseByDate] = @UseByDate OR ([Bin].[UseByDate] IS NULL AND @UseByDate IS NULL)) AND ([Bin].[MfgDate] = @MfgDate OR ([Bin].[MfgDate] IS NULL AND @MfgDate IS NULL))
+SELECT @BatchID = MIN([Batch].[ID]) FROM [WMS_ProdWHBatch] AS [Batch] INNER JOIN [WMS_ProdWHBatchBin] AS [Bin] ON [Bin].[ID] = @BatchBinID
+WHERE [Batch].[ProductID] = [Bin].[ProductID] AND [Batch].[PrincipalID] = [Bin].[PrincipalID] AND [Batch].[WarehouseID] = [Bin].[WarehouseID]
+    AND [Batch].[Serial_Batch] = [Bin].[Serial_Batch] AND [Batch].[GradeID] = [Bin].[GradeID]
+    AND ([Batch].[UseByDate] = [Bin].[UseByDate] OR ([Batch].[UseByDate] IS NULL AND [Bin].[UseByDate] IS NULL))
+    AND ([Batch].[MfgDate] = [Bin].[MfgDate] OR ([Batch].[MfgDate] IS NULL AND [Bin].[MfgDate] IS NULL))
+SET @Shipped = ISNULL(@QtyShipped, 0)
+SET @Picked = ISNULL(@QtyPicked, 0)
+DECLARE SlipLines CURSOR LOCAL FOR
+    SELECT [COL].[CustomerOrderID], [COL].[ID], [COL].[QtyOrdered] - [COL].[QtyShipped]
+    FROM [CustomerOrderLine] AS [COL] INNER JOIN [CustomerOrder] AS [CO] ON [CO].[ID] = [COL].[CustomerOrderID]
+    WHERE [CO].[BulkPickSlipID] = @BulkPickSlipID AND [COL].[ProductID] = @ProductID AND [COL].[QtyOrdered] > [COL].[QtyShipped]
+        AND (ISNULL(@ProductUOMID, 0) = 0 OR [COL].[ProductUOMID] = @ProductUOMID) AND (ISNULL(@DestinationID, 0) = 0 OR [CO].[DestinationID] = @DestinationID)
+        AND [CO].[OperationalStatusID] NOT IN (SELECT [ID] FROM [Param] WHERE [Param] = 'CUSTOMER_ORDER_PHYSICAL_STATUS' AND [NumField1] = 8)
+    ORDER BY [CO].[ID], [COL].[ID]
+OPEN SlipLines
+FETCH NEXT FROM SlipLines INTO @CustomerOrderID, @CustomerOrderLineID, @Wanted
+WHILE @@FETCH_STATUS = 0 AND (@Shipped > 0 OR @Picked > 0)
+BEGIN
+    SET @LineShipped = CASE WHEN @Shipped < @Wanted THEN @Shipped ELSE @Wanted END
+    SET @LinePicked = CASE WHEN @Picked < @Wanted THEN @Picked ELSE @Wanted END
+    INSERT INTO [CustomerOrderBatchDetail] ([CustomerOrderID], [CustomerOrderLineID], [ProductID], [ProdWHBatchBinID], [SerialBatchID], [SerialBatch], [GradeID], [UseByDate], [MfgDate],
+        [QtyOrdered], [QtyPicked], [QtyShipped], [SOHQtyOrdered], [SOHQtyShipped], [PackageID], [PickedFlag], [PickProdAltUOMID], [PickUOMPickedQty], [PickUOMShippedQty])
+    VALUES (@CustomerOrderID, @CustomerOrderLineID, @ProductID, ISNULL(@BatchBinID, 0), ISNULL(@BatchID, 0), ISNULL(@SerialBatch, ''), ISNULL(@GradeID, 0), @UseByDate, @MfgDate,
+        0, @LinePicked, @LineShipped, 0, @LineShipped * @Conversion, ISNULL(@PackageID, 0), ISNULL(@PickedFlag, 0), ISNULL(@ProductUOMID, 0), @LinePicked, @LineShipped)
+    UPDATE [CustomerOrderLine] SET [QtyShipped] = [QtyShipped] + @LineShipped WHERE [ID] = @CustomerOrderLineID
+    SET @Shipped = @Shipped - @LineShipped
+    SET @Picked = @Picked - @LinePicked
+    FETCH NEXT FROM SlipLines INTO @CustomerOrderID, @CustomerOrderLineID, @Wanted
+END
+CLOSE SlipLines
+DEALLOCATE SlipLines
+GO
+
+-- Stock a handheld picked for the slip from another bin than the one it stood in: @QtyPicked (in
+-- the unit @ProductUOMID) of the batch moved from its row in @StockBinLocationID to its row in
+-- @BinLocationID (made when the bin holds none), with the two movement transactions
+-- (StockTransType.STOCKMOVEMENT, 3) referring to the slip. @DestinationID does not change a move.
+CREATE PROCEDURE [dbo].[PickCustOrderBulkSlipkMoveStock] @BulkPickSlipID bigint, @QtyPicked decimal(18,6), @BinLocationID bigint, @ProductID bigint, @ProductUOMID bigint,
+    @SerialBatch nvarchar(255), @GradeID bigint, @UseByDate datetime, @MfgDate datetime, @DestinationID bigint, @StockBinLocationID bigint, @UserID bigint
+AS
+DECLARE @FromID bigint
+DECLARE @ToID bigint
+DECLARE @SOHQty decimal(18,6)
+SET @SOHQty = ISNULL(@QtyPicked, 0) * ISNULL((SELECT [ConversionQty] FROM [ProdAltUOM] WHERE [ID] = @ProductUOMID AND [ConversionQty] <> 0), 1)
+SELECT @FromID = MIN([Bin].[ID]) FROM [WMS_ProdWHBatchBin] AS [Bin] INNER JOIN [CustomerOrderBulkSlip] AS [Slip] ON [Slip].[ID] = @BulkPickSlipID
+WHERE [Bin].[WarehouseID] = [Slip].[WarehouseID] AND (ISNULL([Slip].[PrincipalID], 0) = 0 OR [Bin].[PrincipalID] = [Slip].[PrincipalID]) AND [Bin].[ProductID] = @ProductID
+    AND [Bin].[BinLocationID] = @StockBinLocationID AND [Bin].[Serial_Batch] = ISNULL(@SerialBatch, '') AND [Bin].[GradeID] = ISNULL(@GradeID, 0)
+    AND ([Bin].[UseByDate] = @UseByDate OR ([Bin].[UseByDate] IS NULL AND @UseByDate IS NULL)) AND ([Bin].[MfgDate] = @MfgDate OR ([Bin].[MfgDate] IS NULL AND @MfgDate IS NULL))
+IF NOT EXISTS (SELECT 1 FROM [WMS_ProdWHBatchBin] AS [Bin] INNER JOIN [WMS_ProdWHBatchBin] AS [Source] ON [Source].[ID] = @FromID
+               WHERE [Bin].[BinLocationID] = @BinLocationID AND [Bin].[PrincipalID] = [Source].[PrincipalID] AND [Bin].[WarehouseID] = [Source].[WarehouseID]
+                 AND [Bin].[ProductID] = [Source].[ProductID] AND [Bin].[Serial_Batch] = [Source].[Serial_Batch] AND [Bin].[GradeID] = [Source].[GradeID] AND [Bin].[StockNotesID] = [Source].[StockNotesID]
+                 AND ([Bin].[UseByDate] = [Source].[UseByDate] OR ([Bin].[UseByDate] IS NULL AND [Source].[UseByDate] IS NULL))
+                 AND ([Bin].[MfgDate] = [Source].[MfgDate] OR ([Bin].[MfgDate] IS NULL AND [Source].[MfgDate] IS NULL)))
+    INSERT INTO [WMS_ProdWHBatchBin] ([PrincipalID], [ProductID], [WarehouseID], [BinLocationID], [GradeID], [Serial_Batch], [UseByDate], [MfgDate], [StockNotesID])
+    SELECT [PrincipalID], [ProductID], [WarehouseID], @BinLocationID, [GradeID], [Serial_Batch], [UseByDate], [MfgDate], [StockNotesID] FROM [WMS_ProdWHBatchBin] WHERE [ID] = @FromID
+SELECT @ToID = MIN([Bin].[ID]) FROM [WMS_ProdWHBatchBin] AS [Bin] INNER JOIN [WMS_ProdWHBatchBin] AS [Source] ON [Source].[ID] = @FromID
+WHERE [Bin].[BinLocationID] = @BinLocationID AND [Bin].[PrincipalID] = [Source].[PrincipalID] AND [Bin].[WarehouseID] = [Source].[WarehouseID]
+    AND [Bin].[ProductID] = [Source].[ProductID] AND [Bin].[Serial_Batch] = [Source].[Serial_Batch] AND [Bin].[GradeID] = [Source].[GradeID] AND [Bin].[StockNotesID] = [Source].[StockNotesID]
+    AND ([Bin].[UseByDate] = [Source].[UseByDate] OR ([Bin].[UseByDate] IS NULL AND [Source].[UseByDate] IS NULL))
+    AND ([Bin].[MfgDate] = [Source].[MfgDate] OR ([Bin].[MfgDate] IS NULL AND [Source].[MfgDate] IS NULL))
+UPDATE [WMS_ProdWHBatchBin] SET [SOHQty] = [SOHQty] - @SOHQty, [LastMovement] = GETDATE() WHERE [ID] = @FromID
+UPDATE [WMS_ProdWHBatchBin] SET [SOHQty] = [SOHQty] + @SOHQty, [LastMovement] = GETDATE() WHERE [ID] = @ToID
+INSERT INTO [WMS_StockTransaction] ([PrincipalID], [ProductID], [WarehouseID], [BinLocationID], [Serial_Batch], [GradeID], [Qty], [TransactionQty], [TransactionDate], [TransactionType],
+    [DocumentDate], [ReferenceID], [Reference], [UserID], [UOMID], [UseByDate], [MfgDate], [StockNotesID])
+SELECT [Bin].[PrincipalID], [Bin].[ProductID], [Bin].[WarehouseID], [Bin].[BinLocationID], [Bin].[Serial_Batch], [Bin].[GradeID],
+    CASE WHEN [Bin].[ID] = @FromID THEN -@SOHQty ELSE @SOHQty END, CASE WHEN [Bin].[ID] = @FromID THEN -@QtyPicked ELSE @QtyPicked END, GETDATE(), 3,
+    GETDATE(), @BulkPickSlipID, [Slip].[SlipNumber], @UserID, ISNULL(@ProductUOMID, 0), [Bin].[UseByDate], [Bin].[MfgDate], [Bin].[StockNotesID]
+FROM [WMS_ProdWHBatchBin] AS [Bin] INNER JOIN [CustomerOrderBulkSlip] AS [Slip] ON [Slip].[ID] = @BulkPickSlipID
+WHERE [Bin].[ID] IN (@FromID, @ToID)
 GO

@@ -3,7 +3,7 @@
 ' named here, and nothing else: masking of literals (N'..', [dbo]., Access #dates#, date literal
 ' forms), splitting of batches without semicolons, and the rewrites of one statement (TOP,
 ' alias = expression in a select list, ISNULL, STRING_AGG, a number written before a word,
-' @@IDENTITY/SCOPE_IDENTITY, @@ROWCOUNT, the catalog (sys.objects, sys.columns, OBJECT_ID), DATEADD/DATEDIFF/DATEPART parts, YEAR/MONTH/DAY, Now(), RIGHT, CONVERT/CAST
+' FOR XML PATH(''), @@IDENTITY/SCOPE_IDENTITY, @@ROWCOUNT, the catalog (sys.objects, sys.columns, OBJECT_ID), DATEADD/DATEDIFF/DATEPART parts, YEAR/MONTH/DAY, Now(), RIGHT, CONVERT/CAST
 ' (to dates, DECIMAL(p, s) to text), + beside text, DELETE without FROM, UPDATE/DELETE
 ' .. FROM .. JOIN, (SELECT) UNION (SELECT), CREATE TABLE identity keys, (MAX) and case-insensitive
 ' text; bit and datetime stay, as Mono.Data.Sqlite reads them as Boolean and DateTime). The
@@ -465,6 +465,8 @@ Friend Module SqlRewrites
                                                          "WHERE [M].[type] IN ('table', 'view')) AS columns", RX_OPT)
         sText = RewriteCalls(sText, "OBJECT_ID", Function(lstArgs) If(lstArgs.Count <> 1, Nothing,
             "(SELECT [object_id] FROM " & sObjects & " WHERE [name] = replace(replace(replace(" & lstArgs(0) & ", '[', ''), ']', ''), 'dbo.', '') COLLATE NOCASE)"))
+        ' (SELECT x FROM .. FOR XML PATH('')): the rows' x joined into one text.
+        sText = RewriteForXmlPath(sText)
         ' SELECT alias = expression: SQLite reads a comparison.
         sText = RewriteSelectAliases(sText)
         ' Last identity value of this connection.
@@ -546,6 +548,29 @@ Friend Module SqlRewrites
             Dim sList As String = String.Join(",", lstItems.Select(Function(sItem) rgxItem.Replace(sItem, " $2 AS $1 ")))
             sText = sText.Substring(0, iStart) & sList & sText.Substring(i)
         Next
+        Return sText
+    End Function
+
+    ''' <summary>(SELECT x FROM .. FOR XML PATH('')) becomes (SELECT group_concat(x, '') FROM ..).</summary>
+    Private Function RewriteForXmlPath(ByVal sText As String) As String
+        Dim rgxForXml As New Regex("\bFOR\s+XML\s+PATH\s*\(\s*\x01\d+\x01\s*\)", RX_OPT)
+        Dim mtcForXml As Match = rgxForXml.Match(sText)
+        Do While mtcForXml.Success
+            ' The bracket that opens the subquery.
+            Dim iOpen As Integer = mtcForXml.Index - 1
+            Dim iDepth As Integer = 0
+            Do While iOpen >= 0 AndAlso Not (sText(iOpen) = "("c AndAlso iDepth = 0)
+                If sText(iOpen) = ")"c Then iDepth += 1 Else If sText(iOpen) = "("c Then iDepth -= 1
+                iOpen -= 1
+            Loop
+            Dim sSubquery As String = sText.Substring(iOpen + 1, mtcForXml.Index - iOpen - 1)
+            Dim iSelect As Integer = FindTopLevel(sSubquery, "SELECT", 0)
+            Dim iFrom As Integer = If(iSelect < 0, -1, FindTopLevel(sSubquery, "FROM", iSelect))
+            If iOpen < 0 OrElse iFrom < 0 Then Exit Do
+            sSubquery = sSubquery.Substring(0, iSelect) & "SELECT group_concat(" & sSubquery.Substring(iSelect + 6, iFrom - iSelect - 6) & ", '') " & sSubquery.Substring(iFrom)
+            sText = sText.Substring(0, iOpen + 1) & sSubquery & sText.Substring(mtcForXml.Index + mtcForXml.Length)
+            mtcForXml = rgxForXml.Match(sText)
+        Loop
         Return sText
     End Function
 

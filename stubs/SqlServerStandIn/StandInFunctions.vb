@@ -15,7 +15,7 @@ Friend Module StandInFunctions
         _bRegistered = True
         For Each typFunction As Type In {GetType(FnGetDate), GetType(FnDateAdd), GetType(FnDateDiff), GetType(FnDatePart),
                                          GetType(FnRight), GetType(FnDate), GetType(FnDateTime), GetType(FnServerProperty), GetType(FnLike),
-                                         GetType(FnSysDateTimeOffset), GetType(FnNewID), GetType(FnDataLength)}
+                                         GetType(FnSysDateTimeOffset), GetType(FnNewID), GetType(FnDataLength), GetType(FnStuff)}
             SqliteFunction.RegisterFunction(typFunction)
         Next
     End Sub
@@ -90,6 +90,20 @@ Friend Module StandInFunctions
             If args(0) Is DBNull.Value Then Return DBNull.Value
             If TypeOf args(0) Is Byte() Then Return CLng(CType(args(0), Byte()).Length)
             Return CLng(Convert.ToString(args(0), CultureInfo.InvariantCulture).Length * 2)
+        End Function
+    End Class
+
+    ''' <summary>STUFF(text, start, length, insert): the text with its characters from start (1 the first) for length replaced by insert.</summary>
+    <SqliteFunction(Name:="STUFF", Arguments:=4, FuncType:=FunctionType.Scalar)>
+    Public Class FnStuff
+        Inherits StandInFunction
+        Protected Overrides Function Compute(args() As Object) As Object
+            If args(0) Is DBNull.Value OrElse args(1) Is DBNull.Value OrElse args(2) Is DBNull.Value Then Return DBNull.Value
+            Dim sText As String = Convert.ToString(args(0), CultureInfo.InvariantCulture)
+            Dim iStart As Integer = Convert.ToInt32(args(1))
+            Dim iLength As Integer = Convert.ToInt32(args(2))
+            If iStart < 1 OrElse iStart > sText.Length OrElse iLength < 0 Then Return DBNull.Value
+            Return sText.Substring(0, iStart - 1) & Convert.ToString(args(3), CultureInfo.InvariantCulture) & sText.Substring(Math.Min(sText.Length, iStart - 1 + iLength))
         End Function
     End Class
 

@@ -21,6 +21,8 @@ Public Class StandInFormsTests
         Assert.True(New IniFile.Processor(New CentralHandlerLibrary.Handler("Test", True, 0, False, "", "")).WriteIniFile(typServerInfo))
         Assert.True(Mod_Start.Initialise())
         gchlHandler.SuppressMessages = True
+        ' A new database, as a program started on it: no list rows kept from another.
+        DBStructure.clsParamVar.Reset(gtypConnection)
     End Sub
 
     Private Shared Function Insert(ByVal sSQL As String, ByVal htValues As Hashtable) As Long
@@ -280,6 +282,53 @@ Public Class StandInFormsTests
 
         Call New DBStructure.clsSendSMS_MessageMedia().PostProcess(True, lLogID, Nothing, "", gtypConnection)
         Assert.Equal({0L, lSentID}, gtypConnection.dbcConnector.GetDataSet("SELECT [SMSStatusID] FROM [TMS_ManifestLine] ORDER BY [ID]").Tables(0).Rows.Cast(Of DataRow).Select(Function(r) CLng(r(0))))
+    End Sub
+
+    <Fact>
+    Public Sub BulkPickSlip_PickedOnAHandheld_ShipsEachOrderItsShare_FromTheBinTheStockWasMovedTo()
+        Assert.True(gsecSecurity.Login("admin", "admin", False))
+        ' Ten in bin A-01; two orders of the same product, three and five, on one slip being picked.
+        Dim lPrincipalID As Long = Insert("INSERT INTO [WMS_Principal] ([CustomerID]) VALUES (0)", Nothing)
+        Dim lWarehouseID As Long = Insert("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES ('WH1', 'WH1')", Nothing)
+        Dim lBins As Long() = {"A-01", "B-01"}.Select(Function(sBin) Insert("INSERT INTO [WMS_BinLocation] ([Code], [Description], [WarehouseID]) VALUES (@Code, @Code, @WarehouseID)",
+                                                                              New Hashtable From {{"@Code", sBin}, {"@WarehouseID", lWarehouseID}})).ToArray
+        Dim lProductID As Long = Insert("INSERT INTO [Product] ([Code], [ShortDescription], [LongDescription]) VALUES ('BOLT', 'BOLT', 'BOLT')", Nothing)
+        Assert.True(DBStructure.clsProductWarehouse.InsertWMS_ProdWH(gtypConnection, New cls_WMS_ProdWH With {.ProductID = lProductID, .WarehouseID = lWarehouseID, .PrincipalID = lPrincipalID, .Active = YesNoType.Yes}))
+        Assert.True(DBStructure.clsStockAdjustment.SaveStockAdjustment({New cls_WMS_StockTransaction With {
+            .PrincipalID = lPrincipalID, .WarehouseID = lWarehouseID, .ProductID = lProductID, .BinLocationID = lBins(0), .Qty = 10, .TransactionQty = 10,
+            .TransactionType = StockTransType.STOCKADJUST, .TransactionDate = Now, .DocumentDate = Today, .UserID = gchlHandler.UserID, .Reference = "Count"}}, gtypConnection))
+        Dim lPicking As Long = DBStructure.clsParamVar.GetID(gtypConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.Picking)
+        Dim lSlipID As Long = Insert("INSERT INTO [CustomerOrderBulkSlip] ([SlipNumber], [StatusID], [AssignedToID], [PrincipalID], [WarehouseID]) VALUES ('S1', @Status, @UserID, @PrincipalID, @WarehouseID)",
+                                     New Hashtable From {{"@Status", lPicking}, {"@UserID", gchlHandler.UserID}, {"@PrincipalID", lPrincipalID}, {"@WarehouseID", lWarehouseID}})
+        For Each dQty As Double In {3, 5}
+            Dim typOrder As New cls_CustomerOrder With {.OrderNo = "CO" & dQty, .PrincipalID = lPrincipalID, .WarehouseID = lWarehouseID, .OrderDate = Today, .DeliveryDate = Today,
+                .DateEntered = Now, .LastUpdated = Now, .DeliveryRequired = YesNoType.No, .OperationalStatusID = lPicking}
+            typOrder.CustomerOrderLines.Add(New cls_CustomerOrderLine With {.LineNumber = "1", .ProductID = lProductID, .QtyOrdered = dQty, .SOHQuantity = dQty})
+            With gtypConnection.dbcConnector
+                Assert.True(.BeginTransaction())
+                Assert.True(.ExecTransaction(DBStructure.clsCustomerOrder.GetSQL_Insert_CustomerOrder(typOrder, gtypConnection)))
+                typOrder.ID = .Identity
+                Assert.True(DBStructure.clsCustomerOrder.UpdateCustomerOrder(typOrder, False, False, gtypConnection, Nothing, True))
+                Assert.True(.CommitTransaction())
+            End With
+            Insert("UPDATE [CustomerOrder] SET [BulkPickSlipID] = @SlipID WHERE [ID] = @ID", New Hashtable From {{"@SlipID", lSlipID}, {"@ID", typOrder.ID}})
+        Next
+
+        ' The handheld picked all eight into bin B-01, taking them from A-01.
+        Dim htValues As New Hashtable From {{"@SlipID", lSlipID}, {"@ProductID", lProductID}, {"@PickBin", lBins(1)}, {"@StockBin", lBins(0)}, {"@UserID", gchlHandler.UserID},
+                                            {"@Type", CInt(eServerQueueReferenceType.CustomerOrderBulkPick)}, {"@Action", CInt(eServerQueueAction.CustomerOrderBulkPick)}}
+        Insert("INSERT INTO [ServerCustomerOrderBulkPick] ([BulkPickSlipID], [Notes], [DispatchBinID], [ShortPickFlag]) VALUES (@SlipID, '', 0, 0)", htValues)
+        Insert("INSERT INTO [ServerCustomerOrderBulkPickBatches] ([BulkPickSlipID], [ProductID], [ProductUOMID], [SerialBatch], [GradeID], [BinLocationID], [StockBinLocationID], [PackageID], " &
+               "[QtyPicked], [QtyShipped], [PickedFlag], [CrossDockFlag], [CNItemLineID], [DestinationID]) VALUES (@SlipID, @ProductID, 0, '', 0, @PickBin, @StockBin, 0, 8, 8, 1, 0, 0, 0)", htValues)
+        Insert("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [UserID]) VALUES (@Type, @SlipID, @Action, GETDATE(), @UserID)", htValues)
+        DBStructure.clsServerQueue.ProcessQueue(gtypConnection, Nothing, True)
+
+        Dim fnRows As Func(Of String, String()) = Function(sSQL) gtypConnection.dbcConnector.GetDataSet(sSQL).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(o) If(TypeOf o Is String, o, CDec(o))))).ToArray
+        Assert.Equal(New String() {}, fnRows("SELECT [LastError] FROM [ServerQueue]"))
+        Assert.Equal({"3 3", "5 5"}, fnRows("SELECT [QtyOrdered], [QtyShipped] FROM [CustomerOrderLine] ORDER BY [ID]"))
+        Assert.Equal({lBins(0) & " 2 0", lBins(1) & " 8 8"}, fnRows("SELECT [BinLocationID], [SOHQty], [ReservedQty] FROM [WMS_ProdWHBatchBin] ORDER BY [BinLocationID]"))
+        Assert.Equal({"8"}, fnRows("SELECT [CommittedQty] FROM [WMS_ProdWHBatch]"))
+        Assert.Equal({DBStructure.clsParamVar.GetID(gtypConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.Picked) & " 1"}, fnRows("SELECT DISTINCT [OperationalStatusID], [WasPicked] FROM [CustomerOrder]"))
     End Sub
 
     <Fact>
