@@ -12851,3 +12851,42 @@ SELECT [Bin].[PrincipalID], [Bin].[ProductID], [Bin].[WarehouseID], [Bin].[BinLo
 FROM [WMS_ProdWHBatchBin] AS [Bin] INNER JOIN [CustomerOrderBulkSlip] AS [Slip] ON [Slip].[ID] = @BulkPickSlipID
 WHERE [Bin].[ID] IN (@FromID, @ToID)
 GO
+
+-- ---------------------------------------------------------------- A purchase order received on a handheld (the server's queue, clsServerQueue.ProcessPurchaseOrder)
+-- A purchase order that a handheld receipt starts: principal, warehouse, supplier, reference, the
+-- user and the delivery docket; entered (PURCHASE_ORDER_STATUS 1), the caller then sets the rest
+-- and reads its ID as the connection's identity.
+CREATE PROCEDURE [dbo].[InsertPurchaseOrder] @PrincipalID bigint, @WarehouseID bigint, @SupplierID bigint, @Reference nvarchar(255), @UserID bigint, @DeliveryDocketNo nvarchar(255)
+AS
+INSERT INTO [PurchaseOrder] ([PrincipalID], [WarehouseID], [SupplierID], [Reference], [EnteredByID], [LastUpdatedByID], [DeliveryDocketNo], [OrderDate], [LastUpdated], [StatusID])
+VALUES (@PrincipalID, @WarehouseID, @SupplierID, ISNULL(@Reference, ''), @UserID, @UserID, ISNULL(@DeliveryDocketNo, ''), GETDATE(), GETDATE(),
+        ISNULL((SELECT [ID] FROM [Param] WHERE [Param] = 'PURCHASE_ORDER_STATUS' AND [NumField1] = 1), 0))
+GO
+
+-- One received bin line of the order, in the arguments' order (clsServerQueue): the order line
+-- of the product and unit @UOMID ([ProdAltUOM]; with no @PurchaseOrderLineID, the order's line of
+-- them, or a new one ordering what came), a batch line of it with the batch, grade, use-by date
+-- and bin. Part received (the handheld's order, PURCHASE_ORDER_STATUS 6), as the queue keeps an
+-- existing line's batches, the quantity is only scanned (PDAQtyReceived); else received, on the
+-- line too. @Option (the queue always passes 0) is not used: no caller says what it stands for.
+CREATE PROCEDURE [dbo].[SavePurchaseOrderBinLine] @PurchaseOrderID bigint, @PurchaseOrderLineID bigint, @ProductID bigint, @SerialBatch nvarchar(255), @QtyReceived decimal(18,6),
+    @UOMID bigint, @GradeID bigint, @UseByDate datetime, @BinLocationID bigint, @Option int, @IsPartReceived int
+AS
+DECLARE @Conversion float
+DECLARE @Received decimal(18,6)
+SET @Conversion = ISNULL((SELECT [ConversionQty] FROM [ProdAltUOM] WHERE [ID] = @UOMID AND [ConversionQty] <> 0), 1)
+SET @Received = CASE WHEN ISNULL(@IsPartReceived, 0) = 1 THEN 0 ELSE ISNULL(@QtyReceived, 0) END
+IF ISNULL(@PurchaseOrderLineID, 0) = 0
+    SELECT @PurchaseOrderLineID = MIN([ID]) FROM [PurchaseOrderLine] WHERE [PurchaseOrderID] = @PurchaseOrderID AND [ProductID] = @ProductID AND [ProductUOMID] = ISNULL(@UOMID, 0)
+IF ISNULL(@PurchaseOrderLineID, 0) = 0
+BEGIN
+    INSERT INTO [PurchaseOrderLine] ([PurchaseOrderID], [ProductID], [ProductUOMID], [QtyOrdered], [SOHQtyOrdered])
+    VALUES (@PurchaseOrderID, @ProductID, ISNULL(@UOMID, 0), ISNULL(@QtyReceived, 0), ISNULL(@QtyReceived, 0) * @Conversion)
+    SET @PurchaseOrderLineID = SCOPE_IDENTITY()
+END
+INSERT INTO [PurchaseOrderBatchDetail] ([PurchaseOrderID], [PurchaseOrderLineID], [ProductID], [QtyOrdered], [SOHQtyOrdered], [QtyReceived], [SOHQtyReceived], [PDAQtyReceived],
+    [SerialBatch], [UseByDate], [GradeID], [BinLocationID])
+VALUES (@PurchaseOrderID, @PurchaseOrderLineID, @ProductID, ISNULL(@QtyReceived, 0), ISNULL(@QtyReceived, 0) * @Conversion, @Received, @Received * @Conversion,
+    CASE WHEN ISNULL(@IsPartReceived, 0) = 1 THEN ISNULL(@QtyReceived, 0) ELSE 0 END, ISNULL(@SerialBatch, ''), @UseByDate, ISNULL(@GradeID, 0), ISNULL(@BinLocationID, 0))
+UPDATE [PurchaseOrderLine] SET [QtyReceived] = [QtyReceived] + @Received, [SOHQtyReceived] = [SOHQtyReceived] + @Received * @Conversion WHERE [ID] = @PurchaseOrderLineID
+GO

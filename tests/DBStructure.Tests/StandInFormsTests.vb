@@ -332,6 +332,33 @@ Public Class StandInFormsTests
     End Sub
 
     <Fact>
+    Public Sub PurchaseOrderReceivedOnAHandheld_IsMadeWithItsReceivedLine()
+        Assert.True(gsecSecurity.Login("admin", "admin", False))
+        Dim lPrincipalID As Long = Insert("INSERT INTO [WMS_Principal] ([CustomerID]) VALUES (0)", Nothing)
+        Dim lWarehouseID As Long = Insert("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES ('WH1', 'WH1')", Nothing)
+        Dim lBinID As Long = Insert("INSERT INTO [WMS_BinLocation] ([Code], [Description], [WarehouseID]) VALUES ('R-01', 'R-01', @WarehouseID)", New Hashtable From {{"@WarehouseID", lWarehouseID}})
+        Dim lProductID As Long = Insert("INSERT INTO [Product] ([Code], [ShortDescription], [LongDescription]) VALUES ('NUT', 'NUT', 'NUT')", Nothing)
+        Assert.True(DBStructure.clsProductWarehouse.InsertWMS_ProdWH(gtypConnection, New cls_WMS_ProdWH With {.ProductID = lProductID, .WarehouseID = lWarehouseID, .PrincipalID = lPrincipalID, .Active = YesNoType.Yes}))
+
+        ' Six of a batch received on a handheld into bin R-01, with no order before it (its own number 7001).
+        Dim htValues As New Hashtable From {{"@PrincipalID", lPrincipalID}, {"@WarehouseID", lWarehouseID}, {"@ProductID", lProductID}, {"@BinID", lBinID}, {"@UserID", gchlHandler.UserID},
+                                            {"@Received", DBStructure.clsParamVar.GetID(gtypConnection, "PURCHASE_ORDER_STATUS", 2)}, {"@Today", Today},
+                                            {"@Type", CInt(eServerQueueReferenceType.PurchaseOrder)}, {"@Action", CInt(eServerQueueAction.Update)}}
+        Insert("INSERT INTO [ServerPurchaseOrder] ([PurchaseOrderID], [OrderNo], [BackOrderNo], [OrderDate], [DateWanted], [AllowBackOrderFlag], [PrincipalID], [WarehouseID], [SupplierID], " &
+               "[Reference], [DeliveryDocketNo], [StatusID], [ReceiptDate], [UserID]) VALUES (7001, 'P7001', '', @Today, @Today, 0, @PrincipalID, @WarehouseID, 0, 'Came in', 'DD7', @Received, @Today, @UserID)", htValues)
+        Insert("INSERT INTO [ServerPurchaseOrderBinLine] ([PurchaseOrderID], [PurchaseOrderLineID], [ProductID], [SerialBatch], [QtyReceived], [UOMID], [GradeID], [BinLocationID]) " &
+               "VALUES (7001, 0, @ProductID, 'L1', 6, 0, 0, @BinID)", htValues)
+        Insert("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [UserID]) VALUES (@Type, 7001, @Action, GETDATE(), @UserID)", htValues)
+        DBStructure.clsServerQueue.ProcessQueue(gtypConnection, Nothing, True)
+
+        Dim fnRows As Func(Of String, String()) = Function(sSQL) gtypConnection.dbcConnector.GetDataSet(sSQL).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(o) If(TypeOf o Is String, o, CDec(o))))).ToArray
+        Assert.Equal(New String() {}, fnRows("SELECT [LastError] FROM [ServerQueue]"))
+        Assert.Equal({htValues("@Received") & " Came in DD7"}, fnRows("SELECT [StatusID], [Reference], [DeliveryDocketNo] FROM [PurchaseOrder]"))
+        Assert.Equal({"6 6"}, fnRows("SELECT [QtyOrdered], [QtyReceived] FROM [PurchaseOrderLine]"))
+        Assert.Equal({"6 L1 " & lBinID}, fnRows("SELECT [QtyReceived], [SerialBatch], [BinLocationID] FROM [PurchaseOrderBatchDetail]"))
+    End Sub
+
+    <Fact>
     Public Sub NewJob_TakesItsNumberOnAConnectionOfItsOwn_WhileTheJobsTransactionIsOpen()
         Insert("INSERT INTO [Param] ([Param], [Code], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES ('AUTO_NUMBER', 'COMMON_NUMBER', 4, 1, 'MFG_Job', 'JobNumber', 'J')", Nothing)
         Dim swWatch As Stopwatch = Stopwatch.StartNew()
