@@ -12890,3 +12890,46 @@ VALUES (@PurchaseOrderID, @PurchaseOrderLineID, @ProductID, ISNULL(@QtyReceived,
     CASE WHEN ISNULL(@IsPartReceived, 0) = 1 THEN ISNULL(@QtyReceived, 0) ELSE 0 END, ISNULL(@SerialBatch, ''), @UseByDate, ISNULL(@GradeID, 0), ISNULL(@BinLocationID, 0))
 UPDATE [PurchaseOrderLine] SET [QtyReceived] = [QtyReceived] + @Received, [SOHQtyReceived] = [SOHQtyReceived] + @Received * @Conversion WHERE [ID] = @PurchaseOrderLineID
 GO
+
+-- ---------------------------------------------------------------- A warehouse's quantities put right after a sync (clsSyncConfig's post-processing)
+-- On order in the warehouse ([WMS_ProdWH].[OnOrderQty], FcstOnOrderQty of forecasts) made again
+-- from its open purchase orders as clsPurchaseOrderLine puts them on order (each line's stock
+-- quantity ordered less received; none for a receipted, cancelled or sundry order: PURCHASE_ORDER_STATUS
+-- 2, 3, PURCHASE_ORDER_TYPE 2) and from its stock orders on order (STOCK_ORDER_STATUS 4).
+CREATE PROCEDURE [dbo].[CorrectWHOnOrderQuantities] @WarehouseID bigint
+AS
+UPDATE [WMS_ProdWH] SET
+    [OnOrderQty] = ISNULL((SELECT SUM(CASE WHEN [POL].[SOHQtyOrdered] > [POL].[SOHQtyReceived] THEN [POL].[SOHQtyOrdered] - [POL].[SOHQtyReceived] ELSE 0 END)
+                           FROM [PurchaseOrderLine] AS [POL] INNER JOIN [PurchaseOrder] AS [PO] ON [PO].[ID] = [POL].[PurchaseOrderID]
+                           WHERE [PO].[WarehouseID] = [WMS_ProdWH].[WarehouseID] AND [POL].[ProductID] = [WMS_ProdWH].[ProductID]
+                             AND [PO].[StatusID] NOT IN (SELECT [ID] FROM [Param] WHERE [Param] = 'PURCHASE_ORDER_STATUS' AND [NumField1] IN (2, 3, 5))
+                             AND [PO].[OrderTypeID] NOT IN (SELECT [ID] FROM [Param] WHERE [Param] = 'PURCHASE_ORDER_TYPE' AND [NumField1] = 2)), 0)
+                 + ISNULL((SELECT SUM(CASE WHEN [SOL].[SOHQtyOrdered] > [SOL].[SOHQtyReceived] THEN [SOL].[SOHQtyOrdered] - [SOL].[SOHQtyReceived] ELSE 0 END)
+                           FROM [StockOrderLine] AS [SOL] INNER JOIN [StockOrder] AS [SO] ON [SO].[ID] = [SOL].[StockOrderID]
+                           WHERE [SO].[WarehouseID] = [WMS_ProdWH].[WarehouseID] AND [SO].[PrincipalID] = [WMS_ProdWH].[PrincipalID] AND [SOL].[ProductID] = [WMS_ProdWH].[ProductID]
+                             AND [SO].[StatusID] IN (SELECT [ID] FROM [Param] WHERE [Param] = 'STOCK_ORDER_STATUS' AND [NumField1] = 4)), 0),
+    [FcstOnOrderQty] = ISNULL((SELECT SUM(CASE WHEN [POL].[SOHQtyOrdered] > [POL].[SOHQtyReceived] THEN [POL].[SOHQtyOrdered] - [POL].[SOHQtyReceived] ELSE 0 END)
+                               FROM [PurchaseOrderLine] AS [POL] INNER JOIN [PurchaseOrder] AS [PO] ON [PO].[ID] = [POL].[PurchaseOrderID]
+                               WHERE [PO].[WarehouseID] = [WMS_ProdWH].[WarehouseID] AND [POL].[ProductID] = [WMS_ProdWH].[ProductID]
+                                 AND [PO].[StatusID] IN (SELECT [ID] FROM [Param] WHERE [Param] = 'PURCHASE_ORDER_STATUS' AND [NumField1] = 5)
+                                 AND [PO].[OrderTypeID] NOT IN (SELECT [ID] FROM [Param] WHERE [Param] = 'PURCHASE_ORDER_TYPE' AND [NumField1] = 2)), 0)
+WHERE [WarehouseID] = @WarehouseID
+GO
+
+-- Committed in the warehouse to sales orders ([WMS_ProdWH].[CommittedQty], FcstCommittedQty of
+-- forecasts) made again from its sales order lines as clsSalesOrderLine commits them (each line's
+-- stock quantity ordered less shipped; none for a credit note or an order despatched, delivered,
+-- cancelled, quoted or invoiced: SALES_ORDER_PHYSICAL_STATUS 6, 7, 8, 11, 24; forecasts 9).
+CREATE PROCEDURE [dbo].[CorrectSalesOrderWHCommitments] @WarehouseID bigint
+AS
+UPDATE [WMS_ProdWH] SET
+    [CommittedQty] = ISNULL((SELECT SUM(CASE WHEN [L].[SOHQtyOrdered] > [L].[SOHQtyShipped] THEN [L].[SOHQtyOrdered] - [L].[SOHQtyShipped] ELSE 0 END)
+                             FROM [SalesOrderLine] AS [L] INNER JOIN [SalesOrder] AS [O] ON [O].[ID] = [L].[SalesOrderID]
+                             WHERE [L].[WarehouseID] = [WMS_ProdWH].[WarehouseID] AND [L].[ProductID] = [WMS_ProdWH].[ProductID] AND [O].[IsCreditNote] <> 1
+                               AND [O].[OperationalStatusID] NOT IN (SELECT [ID] FROM [Param] WHERE [Param] = 'SALES_ORDER_PHYSICAL_STATUS' AND [NumField1] IN (6, 7, 8, 9, 11, 24))), 0),
+    [FcstCommittedQty] = ISNULL((SELECT SUM(CASE WHEN [L].[SOHQtyOrdered] > [L].[SOHQtyShipped] THEN [L].[SOHQtyOrdered] - [L].[SOHQtyShipped] ELSE 0 END)
+                                 FROM [SalesOrderLine] AS [L] INNER JOIN [SalesOrder] AS [O] ON [O].[ID] = [L].[SalesOrderID]
+                                 WHERE [L].[WarehouseID] = [WMS_ProdWH].[WarehouseID] AND [L].[ProductID] = [WMS_ProdWH].[ProductID] AND [O].[IsCreditNote] <> 1
+                                   AND [O].[OperationalStatusID] IN (SELECT [ID] FROM [Param] WHERE [Param] = 'SALES_ORDER_PHYSICAL_STATUS' AND [NumField1] = 9)), 0)
+WHERE [WarehouseID] = @WarehouseID
+GO

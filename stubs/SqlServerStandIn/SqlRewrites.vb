@@ -3,7 +3,7 @@
 ' named here, and nothing else: masking of literals (N'..', [dbo]., Access #dates#, date literal
 ' forms), splitting of batches without semicolons, and the rewrites of one statement (TOP,
 ' alias = expression in a select list, ISNULL, STRING_AGG, a number written before a word,
-' FOR XML PATH(''), @@IDENTITY/SCOPE_IDENTITY, @@ROWCOUNT, the catalog (sys.objects, sys.columns, OBJECT_ID), DATEADD/DATEDIFF/DATEPART parts, YEAR/MONTH/DAY, Now(), RIGHT, CONVERT/CAST
+' FOR XML PATH(''), VALUES with column names, @@IDENTITY/SCOPE_IDENTITY, @@ROWCOUNT, the catalog (sys.objects, sys.columns, OBJECT_ID), DATEADD/DATEDIFF/DATEPART parts, YEAR/MONTH/DAY, Now(), RIGHT, CONVERT/CAST
 ' (to dates, DECIMAL(p, s) to text), + beside text, DELETE without FROM, UPDATE/DELETE
 ' .. FROM .. JOIN, (SELECT) UNION (SELECT), CREATE TABLE identity keys, (MAX) and case-insensitive
 ' text; bit and datetime stay, as Mono.Data.Sqlite reads them as Boolean and DateTime). The
@@ -465,6 +465,10 @@ Friend Module SqlRewrites
                                                          "WHERE [M].[type] IN ('table', 'view')) AS columns", RX_OPT)
         sText = RewriteCalls(sText, "OBJECT_ID", Function(lstArgs) If(lstArgs.Count <> 1, Nothing,
             "(SELECT [object_id] FROM " & sObjects & " WHERE [name] = replace(replace(replace(" & lstArgs(0) & ", '[', ''), ']', ''), 'dbo.', '') COLLATE NOCASE)"))
+        ' (VALUES (..), ..) AS alias(c1, ..): SQLite names a VALUES table's columns column1, ..
+        sText = Regex.Replace(sText, "\(\s*(VALUES\b(?:[^()]|\((?:[^()]|\([^()]*\))*\))*)\)\s*AS\s+(\x02\d+\x02|\w+)\s*\(\s*((?:\x02\d+\x02|\w+)(?:\s*,\s*(?:\x02\d+\x02|\w+))*)\s*\)",
+                              Function(m) "(SELECT " & String.Join(", ", m.Groups(3).Value.Split(","c).Select(Function(sColumn, i) "column" & (i + 1) & " AS " & sColumn.Trim())) &
+                                          " FROM (" & m.Groups(1).Value & ")) AS " & m.Groups(2).Value, RX_OPT)
         ' (SELECT x FROM .. FOR XML PATH('')): the rows' x joined into one text.
         sText = RewriteForXmlPath(sText)
         ' SELECT alias = expression: SQLite reads a comparison.

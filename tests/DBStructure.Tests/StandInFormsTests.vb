@@ -359,6 +359,22 @@ Public Class StandInFormsTests
     End Sub
 
     <Fact>
+    Public Sub SyncedPurchaseOrderLines_PutTheirWarehousesOnOrderRight()
+        ' An entered order wanting six more of the product, a cancelled one wanting seven; the warehouse says ninety-nine on order.
+        Dim lWarehouseID As Long = Insert("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES ('WH1', 'WH1')", Nothing)
+        Insert("INSERT INTO [WMS_ProdWH] ([ProductID], [WarehouseID], [PrincipalID], [OnOrderQty]) VALUES (3, @WarehouseID, 1, 99)", New Hashtable From {{"@WarehouseID", lWarehouseID}})
+        Dim gLine As Guid = Guid.NewGuid()
+        For Each oRow As Object() In {New Object() {ePurchaseOrderStatus.Entered, 8, 2, gLine.ToString}, New Object() {ePurchaseOrderStatus.Cancelled, 7, 0, Guid.NewGuid().ToString}}
+            Dim lOrderID As Long = Insert("INSERT INTO [PurchaseOrder] ([WarehouseID], [StatusID]) VALUES (@WarehouseID, @Status)",
+                                          New Hashtable From {{"@WarehouseID", lWarehouseID}, {"@Status", DBStructure.clsParamVar.GetID(gtypConnection, "PURCHASE_ORDER_STATUS", CInt(oRow(0)))}})
+            Insert("INSERT INTO [PurchaseOrderLine] ([PurchaseOrderID], [ProductID], [SOHQtyOrdered], [SOHQtyReceived], [GUID]) VALUES (@OrderID, 3, @Ordered, @Received, @GUID)",
+                   New Hashtable From {{"@OrderID", lOrderID}, {"@Ordered", oRow(1)}, {"@Received", oRow(2)}, {"@GUID", oRow(3)}})
+        Next
+        Assert.True(DBStructure.clsSyncConfig.PostProcessPurchaseOrderLines(gtypConnection, Nothing, New List(Of cls_Sync.SyncResult) From {New cls_Sync.SyncResult With {.GUID = gLine}}))
+        Assert.Equal(6D, CDec(gtypConnection.dbcConnector.GetDataSet("SELECT [OnOrderQty] FROM [WMS_ProdWH]").Tables(0).Rows(0)(0)))
+    End Sub
+
+    <Fact>
     Public Sub NewJob_TakesItsNumberOnAConnectionOfItsOwn_WhileTheJobsTransactionIsOpen()
         Insert("INSERT INTO [Param] ([Param], [Code], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES ('AUTO_NUMBER', 'COMMON_NUMBER', 4, 1, 'MFG_Job', 'JobNumber', 'J')", Nothing)
         Dim swWatch As Stopwatch = Stopwatch.StartNew()
