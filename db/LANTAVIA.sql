@@ -12933,3 +12933,176 @@ UPDATE [WMS_ProdWH] SET
                                    AND [O].[OperationalStatusID] IN (SELECT [ID] FROM [Param] WHERE [Param] = 'SALES_ORDER_PHYSICAL_STATUS' AND [NumField1] = 9)), 0)
 WHERE [WarehouseID] = @WarehouseID
 GO
+
+-- ---------------------------------------------------------------- A sales order bulk pick slip picked on a handheld (the server's queue, clsServerQueue.ProcessSalesOrderBulkSlip)
+-- The slip's orders are those of [SalesOrder].[BulkPickSlipID] not cancelled (SALES_ORDER_PHYSICAL_STATUS 8).
+-- Their lines commit their outstanding stock (ordered less shipped) in [WMS_ProdWH] as
+-- clsSalesOrderLine does (FcstCommittedQty for a forecast, 9; none for a credit note or an order
+-- despatched, delivered, quoted or invoiced: 6, 7, 11, 24). Picked stock is reserved
+-- ([WMS_ProdWHBatchBin].[ReservedQty]) in the order's dispatch bin, or with none in its batch lines' rows.
+
+CREATE PROCEDURE [dbo].[PDA_UpdateBulkSalesOrdCommitments] @BulkPickSlipID bigint
+AS
+UPDATE [WMS_ProdWH] SET
+    [CommittedQty] = [CommittedQty] + ISNULL((SELECT SUM(CASE WHEN [L].[SOHQtyOrdered] > [L].[SOHQtyShipped] THEN [L].[SOHQtyOrdered] - [L].[SOHQtyShipped] ELSE 0 END)
+        FROM [SalesOrderLine] AS [L] INNER JOIN [SalesOrder] AS [O] ON [O].[ID] = [L].[SalesOrderID]
+        WHERE [O].[BulkPickSlipID] = @BulkPickSlipID AND [L].[WarehouseID] = [WMS_ProdWH].[WarehouseID] AND [L].[ProductID] = [WMS_ProdWH].[ProductID] AND [O].[IsCreditNote] <> 1
+          AND [O].[OperationalStatusID] NOT IN (SELECT [ID] FROM [Param] WHERE [Param] = 'SALES_ORDER_PHYSICAL_STATUS' AND [NumField1] IN (6, 7, 8, 9, 11, 24))), 0),
+    [FcstCommittedQty] = [FcstCommittedQty] + ISNULL((SELECT SUM(CASE WHEN [L].[SOHQtyOrdered] > [L].[SOHQtyShipped] THEN [L].[SOHQtyOrdered] - [L].[SOHQtyShipped] ELSE 0 END)
+        FROM [SalesOrderLine] AS [L] INNER JOIN [SalesOrder] AS [O] ON [O].[ID] = [L].[SalesOrderID]
+        WHERE [O].[BulkPickSlipID] = @BulkPickSlipID AND [L].[WarehouseID] = [WMS_ProdWH].[WarehouseID] AND [L].[ProductID] = [WMS_ProdWH].[ProductID] AND [O].[IsCreditNote] <> 1
+          AND [O].[OperationalStatusID] IN (SELECT [ID] FROM [Param] WHERE [Param] = 'SALES_ORDER_PHYSICAL_STATUS' AND [NumField1] = 9)), 0)
+WHERE EXISTS (SELECT 1 FROM [SalesOrderLine] AS [L] INNER JOIN [SalesOrder] AS [O] ON [O].[ID] = [L].[SalesOrderID]
+              WHERE [O].[BulkPickSlipID] = @BulkPickSlipID AND [L].[WarehouseID] = [WMS_ProdWH].[WarehouseID] AND [L].[ProductID] = [WMS_ProdWH].[ProductID])
+GO
+
+-- Before the slip's picks are saved again: its orders' commitments and reservations taken off,
+-- and their lines' stock shipped back to none (the queue sets their quantity shipped to none).
+CREATE PROCEDURE [dbo].[PDA_RollbackSalesOrderBulkSlip] @BulkPickSlipID bigint
+AS
+UPDATE [WMS_ProdWH] SET
+    [CommittedQty] = [CommittedQty] - ISNULL((SELECT SUM(CASE WHEN [L].[SOHQtyOrdered] > [L].[SOHQtyShipped] THEN [L].[SOHQtyOrdered] - [L].[SOHQtyShipped] ELSE 0 END)
+        FROM [SalesOrderLine] AS [L] INNER JOIN [SalesOrder] AS [O] ON [O].[ID] = [L].[SalesOrderID]
+        WHERE [O].[BulkPickSlipID] = @BulkPickSlipID AND [L].[WarehouseID] = [WMS_ProdWH].[WarehouseID] AND [L].[ProductID] = [WMS_ProdWH].[ProductID] AND [O].[IsCreditNote] <> 1
+          AND [O].[OperationalStatusID] NOT IN (SELECT [ID] FROM [Param] WHERE [Param] = 'SALES_ORDER_PHYSICAL_STATUS' AND [NumField1] IN (6, 7, 8, 9, 11, 24))), 0),
+    [FcstCommittedQty] = [FcstCommittedQty] - ISNULL((SELECT SUM(CASE WHEN [L].[SOHQtyOrdered] > [L].[SOHQtyShipped] THEN [L].[SOHQtyOrdered] - [L].[SOHQtyShipped] ELSE 0 END)
+        FROM [SalesOrderLine] AS [L] INNER JOIN [SalesOrder] AS [O] ON [O].[ID] = [L].[SalesOrderID]
+        WHERE [O].[BulkPickSlipID] = @BulkPickSlipID AND [L].[WarehouseID] = [WMS_ProdWH].[WarehouseID] AND [L].[ProductID] = [WMS_ProdWH].[ProductID] AND [O].[IsCreditNote] <> 1
+          AND [O].[OperationalStatusID] IN (SELECT [ID] FROM [Param] WHERE [Param] = 'SALES_ORDER_PHYSICAL_STATUS' AND [NumField1] = 9)), 0)
+WHERE EXISTS (SELECT 1 FROM [SalesOrderLine] AS [L] INNER JOIN [SalesOrder] AS [O] ON [O].[ID] = [L].[SalesOrderID]
+              WHERE [O].[BulkPickSlipID] = @BulkPickSlipID AND [L].[WarehouseID] = [WMS_ProdWH].[WarehouseID] AND [L].[ProductID] = [WMS_ProdWH].[ProductID])
+UPDATE [WMS_ProdWHBatchBin] SET [ReservedQty] = [ReservedQty] - ISNULL((
+    SELECT SUM([D].[SOHQtyShipped]) FROM [SalesOrderBatchDetail] AS [D] INNER JOIN [SalesOrder] AS [O] ON [O].[ID] = [D].[SalesOrderID]
+    INNER JOIN [WMS_ProdWHBatchBin] AS [Bin] ON [Bin].[ID] = [D].[ProdWHBatchBinID]
+    WHERE [O].[BulkPickSlipID] = @BulkPickSlipID
+      AND [O].[OperationalStatusID] NOT IN (SELECT [ID] FROM [Param] WHERE [Param] = 'SALES_ORDER_PHYSICAL_STATUS' AND [NumField1] = 8)
+      AND (([O].[DispatchBinID] = 0 AND [Bin].[ID] = [WMS_ProdWHBatchBin].[ID])
+        OR ([O].[DispatchBinID] > 0 AND [WMS_ProdWHBatchBin].[BinLocationID] = [O].[DispatchBinID] AND [Bin].[PrincipalID] = [WMS_ProdWHBatchBin].[PrincipalID]
+            AND [Bin].[WarehouseID] = [WMS_ProdWHBatchBin].[WarehouseID] AND [Bin].[ProductID] = [WMS_ProdWHBatchBin].[ProductID] AND [Bin].[Serial_Batch] = [WMS_ProdWHBatchBin].[Serial_Batch]
+            AND [Bin].[GradeID] = [WMS_ProdWHBatchBin].[GradeID] AND [Bin].[StockNotesID] = [WMS_ProdWHBatchBin].[StockNotesID]
+            AND ([Bin].[UseByDate] = [WMS_ProdWHBatchBin].[UseByDate] OR ([Bin].[UseByDate] IS NULL AND [WMS_ProdWHBatchBin].[UseByDate] IS NULL))
+            AND ([Bin].[MfgDate] = [WMS_ProdWHBatchBin].[MfgDate] OR ([Bin].[MfgDate] IS NULL AND [WMS_ProdWHBatchBin].[MfgDate] IS NULL))))), 0)
+WHERE [ProductID] IN (SELECT [D].[ProductID] FROM [SalesOrderBatchDetail] AS [D] INNER JOIN [SalesOrder] AS [O] ON [O].[ID] = [D].[SalesOrderID] WHERE [O].[BulkPickSlipID] = @BulkPickSlipID)
+UPDATE [SalesOrderLine] SET [SOHQtyShipped] = 0 WHERE [SalesOrderID] IN (SELECT [ID] FROM [SalesOrder] WHERE [BulkPickSlipID] = @BulkPickSlipID
+    AND [OperationalStatusID] NOT IN (SELECT [ID] FROM [Param] WHERE [Param] = 'SALES_ORDER_PHYSICAL_STATUS' AND [NumField1] = 8))
+GO
+
+-- One pick line of the slip, shared over the slip orders' lines as for a customer order bulk slip
+-- (SaveCustOrdBulkPickBatchLine); the stock row is the slip warehouse's of any principal.
+CREATE PROCEDURE [dbo].[PDA_SaveSalesOrdBulkPickBatchLine] @BulkPickSlipID bigint, @QtyShipped decimal(18,6), @QtyPicked decimal(18,6), @PickedFlag int, @BinLocationID bigint,
+    @ProductID bigint, @ProductUOMID bigint, @SerialBatch nvarchar(255), @GradeID bigint, @UseByDate datetime, @MfgDate datetime, @PackageID bigint
+AS
+DECLARE @Conversion float
+DECLARE @BatchBinID bigint
+DECLARE @BatchID bigint
+DECLARE @SalesOrderID bigint
+DECLARE @SalesOrderLineID bigint
+DECLARE @Wanted decimal(18,6)
+DECLARE @Shipped decimal(18,6)
+DECLARE @Picked decimal(18,6)
+DECLARE @LineShipped decimal(18,6)
+DECLARE @LinePicked decimal(18,6)
+SET @Conversion = ISNULL((SELECT [ConversionQty] FROM [ProdAltUOM] WHERE [ID] = @ProductUOMID AND [ConversionQty] <> 0), 1)
+SELECT @BatchBinID = MIN([Bin].[ID]) FROM [WMS_ProdWHBatchBin] AS [Bin] INNER JOIN [SalesOrderBulkSlip] AS [Slip] ON [Slip].[ID] = @BulkPickSlipID
+WHERE [Bin].[WarehouseID] = [Slip].[WarehouseID] AND [Bin].[ProductID] = @ProductID AND [Bin].[BinLocationID] = @BinLocationID
+    AND [Bin].[Serial_Batch] = ISNULL(@SerialBatch, '') AND [Bin].[GradeID] = ISNULL(@GradeID, 0)
+    AND ([Bin].[UseByDate] = @UseByDate OR ([Bin].[UseByDate] IS NULL AND @UseByDate IS NULL)) AND ([Bin].[MfgDate] = @MfgDate OR ([Bin].[MfgDate] IS NULL AND @MfgDate IS NULL))
+SELECT @BatchID = MIN([Batch].[ID]) FROM [WMS_ProdWHBatch] AS [Batch] INNER JOIN [WMS_ProdWHBatchBin] AS [Bin] ON [Bin].[ID] = @BatchBinID
+WHERE [Batch].[ProductID] = [Bin].[ProductID] AND [Batch].[PrincipalID] = [Bin].[PrincipalID] AND [Batch].[WarehouseID] = [Bin].[WarehouseID]
+    AND [Batch].[Serial_Batch] = [Bin].[Serial_Batch] AND [Batch].[GradeID] = [Bin].[GradeID]
+    AND ([Batch].[UseByDate] = [Bin].[UseByDate] OR ([Batch].[UseByDate] IS NULL AND [Bin].[UseByDate] IS NULL))
+    AND ([Batch].[MfgDate] = [Bin].[MfgDate] OR ([Batch].[MfgDate] IS NULL AND [Bin].[MfgDate] IS NULL))
+SET @Shipped = ISNULL(@QtyShipped, 0)
+SET @Picked = ISNULL(@QtyPicked, 0)
+DECLARE SlipLines CURSOR LOCAL FOR
+    SELECT [L].[SalesOrderID], [L].[ID], [L].[QtyOrdered] - [L].[QtyShipped]
+    FROM [SalesOrderLine] AS [L] INNER JOIN [SalesOrder] AS [O] ON [O].[ID] = [L].[SalesOrderID]
+    WHERE [O].[BulkPickSlipID] = @BulkPickSlipID AND [L].[ProductID] = @ProductID AND [L].[QtyOrdered] > [L].[QtyShipped]
+        AND (ISNULL(@ProductUOMID, 0) = 0 OR [L].[ProductUOMID] = @ProductUOMID)
+        AND [O].[OperationalStatusID] NOT IN (SELECT [ID] FROM [Param] WHERE [Param] = 'SALES_ORDER_PHYSICAL_STATUS' AND [NumField1] = 8)
+    ORDER BY [O].[ID], [L].[ID]
+OPEN SlipLines
+FETCH NEXT FROM SlipLines INTO @SalesOrderID, @SalesOrderLineID, @Wanted
+WHILE @@FETCH_STATUS = 0 AND (@Shipped > 0 OR @Picked > 0)
+BEGIN
+    SET @LineShipped = CASE WHEN @Shipped < @Wanted THEN @Shipped ELSE @Wanted END
+    SET @LinePicked = CASE WHEN @Picked < @Wanted THEN @Picked ELSE @Wanted END
+    INSERT INTO [SalesOrderBatchDetail] ([SalesOrderID], [SalesOrderLineID], [ProductID], [ProdWHBatchBinID], [SerialBatchID], [SerialBatch], [GradeID], [UseByDate], [MfgDate],
+        [QtyOrdered], [QtyPicked], [QtyShipped], [SOHQtyOrdered], [SOHQtyShipped], [PackageID], [PickedFlag])
+    VALUES (@SalesOrderID, @SalesOrderLineID, @ProductID, ISNULL(@BatchBinID, 0), ISNULL(@BatchID, 0), ISNULL(@SerialBatch, ''), ISNULL(@GradeID, 0), @UseByDate, @MfgDate,
+        0, @LinePicked, @LineShipped, 0, @LineShipped * @Conversion, ISNULL(@PackageID, 0), ISNULL(@PickedFlag, 0))
+    UPDATE [SalesOrderLine] SET [QtyShipped] = [QtyShipped] + @LineShipped, [SOHQtyShipped] = [SOHQtyShipped] + @LineShipped * @Conversion WHERE [ID] = @SalesOrderLineID
+    SET @Shipped = @Shipped - @LineShipped
+    SET @Picked = @Picked - @LinePicked
+    FETCH NEXT FROM SlipLines INTO @SalesOrderID, @SalesOrderLineID, @Wanted
+END
+CLOSE SlipLines
+DEALLOCATE SlipLines
+GO
+
+-- The slip picked: each order's picked stock moved from its batch lines' rows into its dispatch
+-- bin (rows made there when missing, with the movement transactions, StockTransType 3) and
+-- reserved there, or with no dispatch bin reserved in its own rows; the orders and the slip
+-- Picked (5), as the queue's other action returns them to Part picked (4) itself.
+CREATE PROCEDURE [dbo].[PDA_PickBulkSalesOrder] @BulkPickSlipID bigint, @UserID bigint
+AS
+DECLARE @SalesOrderID bigint
+DECLARE @DispatchBinID bigint
+DECLARE SlipOrders CURSOR LOCAL FOR
+    SELECT [ID], [DispatchBinID] FROM [SalesOrder] WHERE [BulkPickSlipID] = @BulkPickSlipID
+        AND [OperationalStatusID] NOT IN (SELECT [ID] FROM [Param] WHERE [Param] = 'SALES_ORDER_PHYSICAL_STATUS' AND [NumField1] = 8) ORDER BY [ID]
+OPEN SlipOrders
+FETCH NEXT FROM SlipOrders INTO @SalesOrderID, @DispatchBinID
+WHILE @@FETCH_STATUS = 0
+BEGIN
+    IF @DispatchBinID > 0
+    BEGIN
+        INSERT INTO [WMS_ProdWHBatchBin] ([PrincipalID], [ProductID], [WarehouseID], [BinLocationID], [GradeID], [Serial_Batch], [UseByDate], [MfgDate], [StockNotesID])
+        SELECT DISTINCT [Bin].[PrincipalID], [Bin].[ProductID], [Bin].[WarehouseID], @DispatchBinID, [Bin].[GradeID], [Bin].[Serial_Batch], [Bin].[UseByDate], [Bin].[MfgDate], [Bin].[StockNotesID]
+        FROM [SalesOrderBatchDetail] AS [D] INNER JOIN [WMS_ProdWHBatchBin] AS [Bin] ON [Bin].[ID] = [D].[ProdWHBatchBinID]
+        WHERE [D].[SalesOrderID] = @SalesOrderID AND [D].[SOHQtyShipped] <> 0 AND NOT EXISTS (
+            SELECT 1 FROM [WMS_ProdWHBatchBin] AS [Dsp] WHERE [Dsp].[BinLocationID] = @DispatchBinID AND [Dsp].[PrincipalID] = [Bin].[PrincipalID] AND [Dsp].[WarehouseID] = [Bin].[WarehouseID]
+                AND [Dsp].[ProductID] = [Bin].[ProductID] AND [Dsp].[Serial_Batch] = [Bin].[Serial_Batch] AND [Dsp].[GradeID] = [Bin].[GradeID] AND [Dsp].[StockNotesID] = [Bin].[StockNotesID]
+                AND ([Dsp].[UseByDate] = [Bin].[UseByDate] OR ([Dsp].[UseByDate] IS NULL AND [Bin].[UseByDate] IS NULL))
+                AND ([Dsp].[MfgDate] = [Bin].[MfgDate] OR ([Dsp].[MfgDate] IS NULL AND [Bin].[MfgDate] IS NULL)))
+        INSERT INTO [WMS_StockTransaction] ([PrincipalID], [ProductID], [WarehouseID], [BinLocationID], [Serial_Batch], [GradeID], [Qty], [TransactionQty], [TransactionDate], [TransactionType],
+            [DocumentDate], [ReferenceID], [ReferenceDetailLineID], [Reference], [UserID], [UOMID], [UseByDate], [MfgDate], [StockNotesID], [PackageID])
+        SELECT [Bin].[PrincipalID], [Bin].[ProductID], [Bin].[WarehouseID], [Moves].[BinLocationID], [Bin].[Serial_Batch], [Bin].[GradeID], [Moves].[Sign] * [D].[SOHQtyShipped],
+            [Moves].[Sign] * [D].[QtyShipped], GETDATE(), 3, GETDATE(), @SalesOrderID, [D].[SalesOrderLineID], [O].[OrderNo], @UserID, [L].[ProductUOMID],
+            [Bin].[UseByDate], [Bin].[MfgDate], [Bin].[StockNotesID], [D].[PackageID]
+        FROM [SalesOrderBatchDetail] AS [D] INNER JOIN [WMS_ProdWHBatchBin] AS [Bin] ON [Bin].[ID] = [D].[ProdWHBatchBinID]
+        INNER JOIN [SalesOrder] AS [O] ON [O].[ID] = [D].[SalesOrderID] INNER JOIN [SalesOrderLine] AS [L] ON [L].[ID] = [D].[SalesOrderLineID]
+        INNER JOIN (SELECT -1 AS [Sign], [ID], [BinLocationID] FROM [WMS_ProdWHBatchBin] UNION ALL SELECT 1, [ID], @DispatchBinID FROM [WMS_ProdWHBatchBin]) AS [Moves] ON [Moves].[ID] = [Bin].[ID]
+        WHERE [D].[SalesOrderID] = @SalesOrderID AND [D].[SOHQtyShipped] <> 0 AND [Bin].[BinLocationID] <> @DispatchBinID
+        UPDATE [WMS_ProdWHBatchBin] SET [SOHQty] = [SOHQty] - [Lines].[SOHQuantity], [LastMovement] = GETDATE()
+        FROM [WMS_ProdWHBatchBin] INNER JOIN (
+            SELECT SUM([SOHQtyShipped]) AS [SOHQuantity], [ProdWHBatchBinID] FROM [SalesOrderBatchDetail]
+            WHERE [SalesOrderID] = @SalesOrderID GROUP BY [ProdWHBatchBinID]) AS [Lines] ON [Lines].[ProdWHBatchBinID] = [WMS_ProdWHBatchBin].[ID]
+        WHERE [WMS_ProdWHBatchBin].[BinLocationID] <> @DispatchBinID
+        UPDATE [WMS_ProdWHBatchBin] SET [SOHQty] = [SOHQty] + [Lines].[MovedQuantity], [ReservedQty] = [ReservedQty] + [Lines].[SOHQuantity], [LastMovement] = GETDATE()
+        FROM [WMS_ProdWHBatchBin] INNER JOIN (
+            SELECT SUM([D].[SOHQtyShipped]) AS [SOHQuantity], SUM(CASE WHEN [Bin].[BinLocationID] <> @DispatchBinID THEN [D].[SOHQtyShipped] ELSE 0 END) AS [MovedQuantity],
+                   [Bin].[PrincipalID], [Bin].[WarehouseID], [Bin].[ProductID], [Bin].[Serial_Batch], [Bin].[GradeID], [Bin].[UseByDate], [Bin].[MfgDate], [Bin].[StockNotesID]
+            FROM [SalesOrderBatchDetail] AS [D] INNER JOIN [WMS_ProdWHBatchBin] AS [Bin] ON [Bin].[ID] = [D].[ProdWHBatchBinID]
+            WHERE [D].[SalesOrderID] = @SalesOrderID
+            GROUP BY [Bin].[PrincipalID], [Bin].[WarehouseID], [Bin].[ProductID], [Bin].[Serial_Batch], [Bin].[GradeID], [Bin].[UseByDate], [Bin].[MfgDate], [Bin].[StockNotesID]) AS [Lines]
+        ON [Lines].[PrincipalID] = [WMS_ProdWHBatchBin].[PrincipalID] AND [Lines].[WarehouseID] = [WMS_ProdWHBatchBin].[WarehouseID] AND [Lines].[ProductID] = [WMS_ProdWHBatchBin].[ProductID]
+            AND [Lines].[Serial_Batch] = [WMS_ProdWHBatchBin].[Serial_Batch] AND [Lines].[GradeID] = [WMS_ProdWHBatchBin].[GradeID] AND [Lines].[StockNotesID] = [WMS_ProdWHBatchBin].[StockNotesID]
+            AND ([Lines].[UseByDate] = [WMS_ProdWHBatchBin].[UseByDate] OR ([Lines].[UseByDate] IS NULL AND [WMS_ProdWHBatchBin].[UseByDate] IS NULL))
+            AND ([Lines].[MfgDate] = [WMS_ProdWHBatchBin].[MfgDate] OR ([Lines].[MfgDate] IS NULL AND [WMS_ProdWHBatchBin].[MfgDate] IS NULL))
+        WHERE [WMS_ProdWHBatchBin].[BinLocationID] = @DispatchBinID
+    END
+    ELSE
+        UPDATE [WMS_ProdWHBatchBin] SET [ReservedQty] = [ReservedQty] + [Lines].[SOHQuantity]
+        FROM [WMS_ProdWHBatchBin] INNER JOIN (
+            SELECT SUM([SOHQtyShipped]) AS [SOHQuantity], [ProdWHBatchBinID] FROM [SalesOrderBatchDetail]
+            WHERE [SalesOrderID] = @SalesOrderID AND [ProdWHBatchBinID] > 0 GROUP BY [ProdWHBatchBinID]) AS [Lines] ON [Lines].[ProdWHBatchBinID] = [WMS_ProdWHBatchBin].[ID]
+    FETCH NEXT FROM SlipOrders INTO @SalesOrderID, @DispatchBinID
+END
+CLOSE SlipOrders
+DEALLOCATE SlipOrders
+UPDATE [SalesOrder] SET [OperationalStatusID] = ISNULL((SELECT [ID] FROM [Param] WHERE [Param] = 'SALES_ORDER_PHYSICAL_STATUS' AND [NumField1] = 5), [OperationalStatusID]), [LastUpdated] = GETDATE()
+WHERE [BulkPickSlipID] = @BulkPickSlipID AND [OperationalStatusID] NOT IN (SELECT [ID] FROM [Param] WHERE [Param] = 'SALES_ORDER_PHYSICAL_STATUS' AND [NumField1] = 8)
+UPDATE [SalesOrderBulkSlip] SET [StatusID] = ISNULL((SELECT [ID] FROM [Param] WHERE [Param] = 'SALES_ORDER_PHYSICAL_STATUS' AND [NumField1] = 5), [StatusID]), [LastUpdated] = GETDATE()
+WHERE [ID] = @BulkPickSlipID
+GO

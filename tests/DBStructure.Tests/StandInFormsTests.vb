@@ -375,6 +375,47 @@ Public Class StandInFormsTests
     End Sub
 
     <Fact>
+    Public Sub SalesOrderBulkPickSlip_PickedOnAHandheld_ShipsEachOrderItsShare_AndReservesInsteadOfCommitting()
+        Assert.True(gsecSecurity.Login("admin", "admin", False))
+        ' Ten in bin A-01; two sales orders of the same product, three and five, committed, on one slip whose pick job is out.
+        Dim lPrincipalID As Long = Insert("INSERT INTO [WMS_Principal] ([CustomerID]) VALUES (0)", Nothing)
+        Dim lWarehouseID As Long = Insert("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES ('WH1', 'WH1')", Nothing)
+        Dim lBinID As Long = Insert("INSERT INTO [WMS_BinLocation] ([Code], [Description], [WarehouseID]) VALUES ('A-01', 'A-01', @WarehouseID)", New Hashtable From {{"@WarehouseID", lWarehouseID}})
+        Dim lProductID As Long = Insert("INSERT INTO [Product] ([Code], [ShortDescription], [LongDescription]) VALUES ('BOLT', 'BOLT', 'BOLT')", Nothing)
+        Assert.True(DBStructure.clsProductWarehouse.InsertWMS_ProdWH(gtypConnection, New cls_WMS_ProdWH With {.ProductID = lProductID, .WarehouseID = lWarehouseID, .PrincipalID = lPrincipalID, .Active = YesNoType.Yes}))
+        Assert.True(DBStructure.clsStockAdjustment.SaveStockAdjustment({New cls_WMS_StockTransaction With {
+            .PrincipalID = lPrincipalID, .WarehouseID = lWarehouseID, .ProductID = lProductID, .BinLocationID = lBinID, .Qty = 10, .TransactionQty = 10,
+            .TransactionType = StockTransType.STOCKADJUST, .TransactionDate = Now, .DocumentDate = Today, .UserID = gchlHandler.UserID, .Reference = "Count"}}, gtypConnection))
+        Dim lPickJob As Long = DBStructure.clsParamVar.GetID(gtypConnection, "SALES_ORDER_PHYSICAL_STATUS", eSalesOrdPhysicalStatus.PickJobGenerated)
+        Dim lSlipID As Long = Insert("INSERT INTO [SalesOrderBulkSlip] ([SlipNumber], [StatusID], [AssignedToID], [WarehouseID]) VALUES ('S1', @Status, @UserID, @WarehouseID)",
+                                     New Hashtable From {{"@Status", lPickJob}, {"@UserID", gchlHandler.UserID}, {"@WarehouseID", lWarehouseID}})
+        For Each dQty As Double In {3, 5}
+            Dim lOrderID As Long = Insert("INSERT INTO [SalesOrder] ([OrderNo], [OperationalStatusID], [BulkPickSlipID]) VALUES ('SO1', @Status, @SlipID)", New Hashtable From {{"@Status", lPickJob}, {"@SlipID", lSlipID}})
+            Insert("INSERT INTO [SalesOrderLine] ([SalesOrderID], [ProductID], [WarehouseID], [QtyOrdered], [SOHQtyOrdered]) VALUES (@OrderID, @ProductID, @WarehouseID, @Qty, @Qty)",
+                   New Hashtable From {{"@OrderID", lOrderID}, {"@ProductID", lProductID}, {"@WarehouseID", lWarehouseID}, {"@Qty", dQty}})
+            Assert.True(DBStructure.clsSalesOrderLine.ReApplyCommittments(lOrderID, lPickJob, gtypConnection))
+        Next
+        Dim fnRows As Func(Of String, String()) = Function(sSQL) gtypConnection.dbcConnector.GetDataSet(sSQL).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(o) If(TypeOf o Is String, o, CDec(o))))).ToArray
+        Assert.Equal({"8"}, fnRows("SELECT [CommittedQty] FROM [WMS_ProdWH]"))
+
+        ' The handheld picked all eight from A-01, and the server's queue applies the pick.
+        Dim htValues As New Hashtable From {{"@SlipID", lSlipID}, {"@ProductID", lProductID}, {"@BinID", lBinID}, {"@UserID", gchlHandler.UserID},
+                                            {"@Type", CInt(eServerQueueReferenceType.SalesOrderBulkSlip)}, {"@Action", CInt(eServerQueueAction.Update)}}
+        Insert("INSERT INTO [ServerSalesOrderBulkPick] ([BulkPickSlipID], [Notes], [DispatchBinID], [ShortPickFlag]) VALUES (@SlipID, '', 0, 0)", htValues)
+        Insert("INSERT INTO [ServerSalesOrderBulkPickBatches] ([BulkPickSlipID], [ProductID], [SerialBatch], [GradeID], [QtyShipped], [QtyPicked], [PickedFlag], [ProductUOMID], [PackageID], [BinLocationID]) " &
+               "VALUES (@SlipID, @ProductID, '', 0, 8, 8, 1, 0, 0, @BinID)", htValues)
+        Insert("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [UserID]) VALUES (@Type, @SlipID, @Action, GETDATE(), @UserID)", htValues)
+        DBStructure.clsServerQueue.ProcessQueue(gtypConnection, Nothing, True)
+
+        Assert.Equal(New String() {}, fnRows("SELECT [LastError] FROM [ServerQueue]"))
+        Assert.Equal({"3 3", "5 5"}, fnRows("SELECT [QtyOrdered], [QtyShipped] FROM [SalesOrderLine] ORDER BY [ID]"))
+        Assert.Equal({"10 8"}, fnRows("SELECT [SOHQty], [ReservedQty] FROM [WMS_ProdWHBatchBin]"))
+        Assert.Equal({"0"}, fnRows("SELECT [CommittedQty] FROM [WMS_ProdWH]"))
+        Dim lPicked As Long = DBStructure.clsParamVar.GetID(gtypConnection, "SALES_ORDER_PHYSICAL_STATUS", eSalesOrdPhysicalStatus.Picked)
+        Assert.Equal({CStr(lPicked)}, fnRows("SELECT [OperationalStatusID] FROM [SalesOrder] UNION SELECT [StatusID] FROM [SalesOrderBulkSlip]"))
+    End Sub
+
+    <Fact>
     Public Sub NewJob_TakesItsNumberOnAConnectionOfItsOwn_WhileTheJobsTransactionIsOpen()
         Insert("INSERT INTO [Param] ([Param], [Code], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES ('AUTO_NUMBER', 'COMMON_NUMBER', 4, 1, 'MFG_Job', 'JobNumber', 'J')", Nothing)
         Dim swWatch As Stopwatch = Stopwatch.StartNew()
