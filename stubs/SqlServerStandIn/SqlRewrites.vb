@@ -167,7 +167,7 @@ Friend Module SqlRewrites
 
     Private ReadOnly _sStatementWords As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
         "INSERT", "UPDATE", "DELETE", "DECLARE", "IF", "EXEC", "EXECUTE", "CREATE", "DROP", "ALTER",
-        "TRUNCATE", "PRINT", "COMMIT", "ROLLBACK", "WHILE", "RETURN", "OPEN", "FETCH", "CLOSE", "DEALLOCATE"}
+        "TRUNCATE", "PRINT", "COMMIT", "ROLLBACK", "WHILE", "RETURN", "OPEN", "FETCH", "CLOSE", "DEALLOCATE", "RAISERROR"}
     Private ReadOnly _sSetOptions As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
         "NOCOUNT", "ANSI_NULLS", "ANSI_PADDING", "ANSI_WARNINGS", "QUOTED_IDENTIFIER", "IDENTITY_INSERT",
         "XACT_ABORT", "DATEFORMAT", "TRANSACTION", "ARITHABORT", "CONCAT_NULL_YIELDS_NULL", "LANGUAGE",

@@ -1,7 +1,7 @@
 ' Stand-in for SQL Server and the MS Access engine on SQLite (Mono.Data.Sqlite): not a database server.
 ' A command runs a T-SQL batch: it splits it into statements (SqlRewrites), keeps DECLAREd
 ' variables, table variables (as temporary tables) and cursors, follows IF [NOT] EXISTS .. ELSE,
-' WHILE and BEGIN .. END, and hands each statement, rewritten, to SQLite. Result sets come back as DataTables through a DataTableReader. A CREATE FUNCTION or
+' WHILE and BEGIN .. END, raises RAISERROR's errors, and hands each statement, rewritten, to SQLite. Result sets come back as DataTables through a DataTableReader. A CREATE FUNCTION or
 ' CREATE PROCEDURE batch keeps its text in the database: a function is put in place of its calls,
 ' a procedure's statements run on EXEC with its arguments bound. A CREATE TABLE gets triggers
 ' that store its bit columns as SQL Server does; an INSERT without a column list gets the
@@ -221,6 +221,11 @@ Public Class StandInCommand
                 If bExecute Then RunProcedure(typState, sUnit)
             Case "RETURN"
                 If bExecute Then typState.Position = typState.Units.Count
+            Case "RAISERROR"
+                ' RAISERROR (message, severity, state, ..): from severity 11 on an error the caller gets.
+                If Not bExecute Then Exit Select
+                Dim lstArgs As List(Of String) = SqlRewrites.SplitList(Regex.Replace(sUnit, "^RAISERROR\s*\((.*)\)\s*$", "$1", RegexOptions.IgnoreCase Or RegexOptions.Singleline))
+                If lstArgs.Count > 1 AndAlso Convert.ToInt64(Evaluate(typState, lstArgs(1))) >= 11 Then Throw New StandInException(Convert.ToString(Evaluate(typState, lstArgs(0))))
             Case "PRINT", "ELSE", "END"
             Case Else
                 If Not bExecute Then Exit Select

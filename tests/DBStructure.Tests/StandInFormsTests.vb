@@ -416,6 +416,24 @@ Public Class StandInFormsTests
     End Sub
 
     <Fact>
+    Public Sub ServiceChargeWhoseLinesMissItsTotal_IsRefusedByTheDatabase_OneThatAddsUpIsNot()
+        ' Lines of 40 and 60 under a charge of 100.50; the same lines under a charge of 100.
+        Dim fnCharge As Func(Of Decimal, Long) = Function(decSubTotal)
+                                                     Dim lChargeID As Long = Insert("INSERT INTO [WMS_ServiceCharge] ([ServiceChargeNo], [SubTotal]) VALUES ('SC1', @SubTotal)", New Hashtable From {{"@SubTotal", decSubTotal}})
+                                                     For Each dTotal As Double In {40, 60}
+                                                         Insert("INSERT INTO [WMS_ServiceChargeLine] ([ServiceChargeID], [LineTotal]) VALUES (@ChargeID, @Total)", New Hashtable From {{"@ChargeID", lChargeID}, {"@Total", dTotal}})
+                                                     Next
+                                                     Return lChargeID
+                                                 End Function
+        For Each oCase As Object() In {New Object() {100.5D, False}, New Object() {100D, True}}
+            Dim lChargeID As Long = fnCharge(CDec(oCase(0)))
+            Assert.True(gtypConnection.dbcConnector.BeginTransaction())
+            Assert.Equal(CBool(oCase(1)), DBStructure.clsPreInvoice_ServiceCharge.AddToConsolidatedPreInvoice(lChargeID, 1, gtypConnection))
+            gtypConnection.dbcConnector.RollbackTransaction()
+        Next
+    End Sub
+
+    <Fact>
     Public Sub NewJob_TakesItsNumberOnAConnectionOfItsOwn_WhileTheJobsTransactionIsOpen()
         Insert("INSERT INTO [Param] ([Param], [Code], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES ('AUTO_NUMBER', 'COMMON_NUMBER', 4, 1, 'MFG_Job', 'JobNumber', 'J')", Nothing)
         Dim swWatch As Stopwatch = Stopwatch.StartNew()
