@@ -1,10 +1,11 @@
 ' Stand-in for SQL Server and the MS Access engine on SQLite (Mono.Data.Sqlite): not a database server.
 ' A command runs a T-SQL batch: it splits it into statements (SqlRewrites), keeps DECLAREd
 ' variables, table variables (as temporary tables) and cursors, follows IF [NOT] EXISTS .. ELSE,
-' WHILE and BEGIN .. END, and hands each statement, rewritten, to SQLite. Result sets come back as DataTables through a DataTableReader. A CREATE FUNCTION or
+' WHILE and BEGIN .. END, raises RAISERROR's errors, and hands each statement, rewritten, to SQLite. Result sets come back as DataTables through a DataTableReader. A CREATE FUNCTION or
 ' CREATE PROCEDURE batch keeps its text in the database: a function is put in place of its calls,
 ' a procedure's statements run on EXEC with its arguments bound. A CREATE TABLE gets triggers
-' that store its bit columns as SQL Server does.
+' that store its bit columns as SQL Server does; an INSERT without a column list gets the
+' table's columns but its identity.
 Imports System.Text.RegularExpressions
 
 Public Class StandInCommand
@@ -220,14 +221,29 @@ Public Class StandInCommand
                 If bExecute Then RunProcedure(typState, sUnit)
             Case "RETURN"
                 If bExecute Then typState.Position = typState.Units.Count
+            Case "RAISERROR"
+                ' RAISERROR (message, severity, state, ..): from severity 11 on an error the caller gets.
+                If Not bExecute Then Exit Select
+                Dim lstArgs As List(Of String) = SqlRewrites.SplitList(Regex.Replace(sUnit, "^RAISERROR\s*\((.*)\)\s*$", "$1", RegexOptions.IgnoreCase Or RegexOptions.Singleline))
+                If lstArgs.Count > 1 AndAlso Convert.ToInt64(Evaluate(typState, lstArgs(1))) >= 11 Then Throw New StandInException(Convert.ToString(Evaluate(typState, lstArgs(0))))
             Case "PRINT", "ELSE", "END"
             Case Else
                 If Not bExecute Then Exit Select
                 Dim mtcAssign As Match = Regex.Match(sUnit, "^SELECT\s+(@\w+)\s*=\s*(.*)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+                Dim mtcNumbering As Match = Regex.Match(sUnit, "^UPDATE\s+(\S+)\s+SET\s+(@\w+)\s*=\s*(\x02\d+\x02|\w+)\s*=(.*?)(\bWHERE\b.*)?$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
                 If mtcAssign.Success Then
                     ' SELECT @var = expression FROM ..: the last row's value.
                     Dim dtValue As DataTable = RunStatement(typState, "SELECT " & mtcAssign.Groups(2).Value, False)
                     If dtValue IsNot Nothing AndAlso dtValue.Rows.Count > 0 Then typState.Variables(mtcAssign.Groups(1).Value) = dtValue.Rows(dtValue.Rows.Count - 1)(0)
+                ElseIf mtcNumbering.Success Then
+                    ' UPDATE t SET @v = c = expression [WHERE w]: row by row, c takes the expression with
+                    ' @v as the row before left it, and @v takes c.
+                    Dim sTable As String = mtcNumbering.Groups(1).Value
+                    For Each drwRow As DataRow In RunStatement(typState, "SELECT rowid FROM " & sTable & " " & mtcNumbering.Groups(5).Value & " ORDER BY rowid", False).Rows
+                        typState.Variables("@StandIn_RowID") = drwRow(0)
+                        RunStatement(typState, "UPDATE " & sTable & " SET " & mtcNumbering.Groups(3).Value & " = " & mtcNumbering.Groups(4).Value & " WHERE rowid = @StandIn_RowID")
+                        typState.Variables(mtcNumbering.Groups(2).Value) = Evaluate(typState, mtcNumbering.Groups(3).Value & " FROM " & sTable & " WHERE rowid = @StandIn_RowID")
+                    Next
                 Else
                     RunStatement(typState, sUnit)
                 End If
@@ -236,16 +252,46 @@ Public Class StandInCommand
 
     ''' <summary>Keeps a function or procedure of the schema, as written, in the database (StandIn_Routine) and in the connection.</summary>
     Private Sub CreateRoutine(ByVal sName As String, ByVal rtnCreated As SqlRewrites.Routine)
-        Using cmdSqlite As New SqliteCommand("CREATE TABLE IF NOT EXISTS [StandIn_Routine] ([Name] TEXT PRIMARY KEY COLLATE NOCASE, [Definition] TEXT); " &
-                                             "INSERT OR REPLACE INTO [StandIn_Routine] ([Name], [Definition]) VALUES (@Name, @Definition)", _conConnection.InnerConnection)
-            Dim trnCurrent As StandInTransaction = If(_trnTransaction, _conConnection.CurrentTransaction)
-            If trnCurrent IsNot Nothing AndAlso trnCurrent.InnerTransaction IsNot Nothing Then cmdSqlite.Transaction = trnCurrent.InnerTransaction
+        Using cmdSqlite As SqliteCommand = InnerCommand("CREATE TABLE IF NOT EXISTS [StandIn_Routine] ([Name] TEXT PRIMARY KEY COLLATE NOCASE, [Type] TEXT, [Definition] TEXT); " &
+                                                        "INSERT OR REPLACE INTO [StandIn_Routine] ([Name], [Type], [Definition]) VALUES (@Name, @Type, @Definition)")
             cmdSqlite.Parameters.Add(New SqliteParameter("@Name", sName))
+            ' The type as SQL Server's catalog (sys.objects) names it.
+            cmdSqlite.Parameters.Add(New SqliteParameter("@Type", {"FN", "IF", "P"}(rtnCreated.Kind)))
             cmdSqlite.Parameters.Add(New SqliteParameter("@Definition", _sCommandText))
             cmdSqlite.ExecuteNonQuery()
         End Using
         _conConnection.Functions(sName) = rtnCreated
     End Sub
+
+    ''' <summary>An SQLite command on the SQLite connection that commands run on, in the current transaction.</summary>
+    Private Function InnerCommand(ByVal sSQL As String) As SqliteCommand
+        Dim cmdSqlite As New SqliteCommand(sSQL, _conConnection.InnerConnection)
+        Dim trnCurrent As StandInTransaction = If(_trnTransaction, _conConnection.CurrentTransaction)
+        If trnCurrent IsNot Nothing AndAlso trnCurrent.InnerTransaction IsNot Nothing Then cmdSqlite.Transaction = trnCurrent.InnerTransaction
+        Return cmdSqlite
+    End Function
+
+    ''' <summary>
+    ''' INSERT INTO t SELECT/VALUES .. without a column list: SQL Server fills the columns after t's
+    ''' identity column, SQLite every column; the statement gets the list of t's other columns.
+    ''' </summary>
+    Private Function InsertColumnList(ByVal sUnit As String, ByVal mskSQL As SqlRewrites.MaskedSql) As String
+        Dim mtcInsert As Match = Regex.Match(sUnit, "^\s*INSERT\s+(?:INTO\s+)?(\x02\d+\x02|\[[^\]]+\]|\w+)\s*(?=SELECT\b|VALUES\b|\(\s*SELECT\b)", RegexOptions.IgnoreCase)
+        If Not mtcInsert.Success Then Return sUnit
+        Dim lstColumns As New List(Of String)
+        Dim bIdentity As Boolean = False
+        Using cmdColumns As SqliteCommand = InnerCommand("SELECT [name], [pk] = 1 AND EXISTS (SELECT 1 FROM sqlite_master WHERE [name] = @Table COLLATE NOCASE AND instr(upper([sql]), 'AUTOINCREMENT') > 0) " &
+                                                         "FROM pragma_table_info(@Table) ORDER BY [cid]")
+            cmdColumns.Parameters.Add(New SqliteParameter("@Table", SqlRewrites.PlainName(mtcInsert.Groups(1).Value, mskSQL)))
+            Using rdrColumns As SqliteDataReader = cmdColumns.ExecuteReader()
+                Do While rdrColumns.Read()
+                    If Convert.ToInt64(rdrColumns.GetValue(1)) = 1 Then bIdentity = True Else lstColumns.Add(SqlRewrites.NameMark(mskSQL, rdrColumns.GetString(0)))
+                Loop
+            End Using
+        End Using
+        If Not bIdentity Then Return sUnit
+        Return sUnit.Substring(0, mtcInsert.Length) & " (" & String.Join(", ", lstColumns) & ") " & sUnit.Substring(mtcInsert.Length)
+    End Function
 
     ''' <summary>
     ''' EXEC name [@parameter =] value [OUTPUT], ..: runs the procedure's statements with its
@@ -334,12 +380,11 @@ Public Class StandInCommand
         Next
         sUnit = Regex.Replace(sUnit, "@@FETCH_STATUS\b", typState.FetchStatus.ToString(), RegexOptions.IgnoreCase)
         sUnit = SqlRewrites.InlineFunctions(sUnit, typState.Masked, _conConnection.Functions, AddressOf TableFunctionColumns)
+        sUnit = InsertColumnList(sUnit, typState.Masked)
         Dim sSQL As String = SqlRewrites.Unmask(SqlRewrites.RewriteStatement(sUnit, typState.Masked), typState.Masked)
         Dim dtResult As DataTable = Nothing
 
-        Using cmdSqlite As New SqliteCommand(sSQL, _conConnection.InnerConnection)
-            Dim trnCurrent As StandInTransaction = If(_trnTransaction, _conConnection.CurrentTransaction)
-            If trnCurrent IsNot Nothing AndAlso trnCurrent.InnerTransaction IsNot Nothing Then cmdSqlite.Transaction = trnCurrent.InnerTransaction
+        Using cmdSqlite As SqliteCommand = InnerCommand(sSQL)
             cmdSqlite.CommandTimeout = CommandTimeout
             For Each prmCaller As SqliteParameter In _cmdParameters.Parameters
                 If Not typState.UsesCommandParameters Then Exit For
