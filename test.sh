@@ -8,8 +8,10 @@ RUNNER="$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')
 TESTS=$(ls tests/*/bin/Release/net48/*.Tests.dll 2>/dev/null || true)
 if [ -z "$TESTS" ]; then echo "no test project built yet"; exit 0; fi
 set +e
-xvfb-run -a mono "$RUNNER" $TESTS -parallel none -noshadow | tee /tmp/lantavia-tests.txt
+OUT=$(mktemp)
+xvfb-run -a mono "$RUNNER" $TESTS -parallel none -noshadow | tee "$OUT"
 RC=${PIPESTATUS[0]}
 # The plain closing line: totals over every test assembly.
-grep -oE "Total: +[0-9]+, Errors: +[0-9]+, Failed: +[0-9]+" /tmp/lantavia-tests.txt | awk -F'[:,] *' '{t+=$2; e+=$4; f+=$6} END {printf "%d passed, %d failed\n", t-e-f, e+f}'
+grep -oE "Total: +[0-9]+, Errors: +[0-9]+, Failed: +[0-9]+" "$OUT" | awk -F'[:,] *' '{t+=$2; e+=$4; f+=$6} END {printf "%d passed, %d failed\n", t-e-f, e+f}'
+rm -f "$OUT"
 exit $RC
