@@ -90,77 +90,152 @@ Public Class PricingTests
         Return gtypConnection.dbcConnector.GetDataSet(sSQL).Tables(0).Rows
     End Function
 
-    ''' <summary>A pricing code on one table (the customers), priced by quantity break; lCustomerID is its customer CUST1.</summary>
-    Private Shared Function AddCustomerPricingCode(ByRef lCustomerID As Long) As Long
-        Dim lEnumID As Long = Exec("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', @Enum, 'Customer', @Enum, 'Customer')",
-                                   New Hashtable From {{"@Enum", CInt(enumPricingTableType.Debtor)}})
-        Dim lTableID As Long = Exec("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PRICING_TABLE', 'CUSTOMER', 'Customer', @Enum)", New Hashtable From {{"@Enum", lEnumID}})
-        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [Debtor] ([DebtorNo], [DebtorName]) VALUES ('CUST1', 'First customer')"))
-        lCustomerID = CLng(Rows("SELECT [ID] FROM [Debtor] WHERE [DebtorNo] = 'CUST1'")(0)(0))
-        Return Exec("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [FlagField1], [TextField3]) VALUES ('PRICING_CODE', 'CUSTRATE', 'Customer rate', @Table, 1, @Type)",
-                    New Hashtable From {{"@Table", lTableID}, {"@Type", CInt(enumPricingType.TMS_Pricing)}})
+    Private Shared Function Box(ByVal frmForm As Form, ByVal sName As String) As LANTAVIA_DX_Controls.LANTAVIA_DX_Textbox_Advanced
+        Return Ctl(Of LANTAVIA_DX_Controls.LANTAVIA_DX_Textbox_Advanced)(frmForm, sName)
     End Function
 
-    <Fact>
-    Public Sub Pricing_SavesACodesPriceWithTwoQuantityBreaks_AndShowsItAgain()
-        Dim lCustomerID As Long
-        Dim lCodeID As Long = AddCustomerPricingCode(lCustomerID)
-
-        Dim frmPricing As DBStructure.frmPricing = Open(Of DBStructure.frmPricing)("mnupricing_entry")
-        Assert.Contains(Ctl(Of Control)(frmPricing, "lblPricingCode").Text & " must not be empty", Click(frmPricing, "btnSave"))
-        Assert.Equal(0, Rows("SELECT * FROM [PricingHeader]").Count)
-
-        Ctl(Of LANTAVIA_DX_Controls.LANTAVIA_DX_Textbox_Advanced)(frmPricing, "txtPricingCode").PopulateDetails(lCodeID)
-        Ctl(Of LANTAVIA_DX_Controls.LANTAVIA_DX_Textbox_Advanced)(frmPricing, "txtPricingTable_1").PopulateDetails(lCustomerID)
-        Ctl(Of Control)(frmPricing, "txtFixedValue").Text = "12.5"
-        Dim dtvBreaks As DataView = CType(Ctl(Of LANTAVIAGrid.XtraDBGrid)(frmPricing, "grdQtyBreak").DataSource, DataView)
-        dtvBreaks.Table.Rows.Clear()
-        dtvBreaks.Table.Rows.Add(1D, "", 0D, 3D)
-        dtvBreaks.Table.Rows.Add(10D, "", 0D, 2.5D)
-        Dim sSaved As String = Click(frmPricing, "btnSave")
-        Assert.Contains("The record has been saved.", sSaved)
-        Assert.Equal(1, Rows("SELECT * FROM [PricingHeader]").Count)
-
-        Dim frmAgain As DBStructure.frmPricing = Open(Of DBStructure.frmPricing)("mnupricing_entry")
-        Ctl(Of LANTAVIA_DX_Controls.LANTAVIA_DX_Textbox_Advanced)(frmAgain, "txtPricingCode").PopulateDetails(lCodeID)
-        Ctl(Of LANTAVIA_DX_Controls.LANTAVIA_DX_Textbox_Advanced)(frmAgain, "txtPricingTable_1").PopulateDetails(lCustomerID)
-        Assert.Equal(12.5, Val(Ctl(Of Control)(frmAgain, "txtFixedValue").Text))
-        Dim lstBreaks = CType(Ctl(Of LANTAVIAGrid.XtraDBGrid)(frmAgain, "grdQtyBreak").DataSource, DataView).Cast(Of DataRowView).Where(Function(r) Not IsDBNull(r("QtyFrom"))).Select(Function(r) CDec(r("QtyFrom")) & "-" & r("QtyTo").ToString & "@" & CDec(r("ValuePerUnit"))).ToList
-        Assert.Equal({"1-10@3", "10-@2.5"}, lstBreaks)
-    End Sub
-
-    <Fact>
-    Public Sub PromotionPrice_SavesAPromotionForAProductAndACustomer_AndShowsItAgain()
-        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [Debtor] ([DebtorNo], [DebtorName]) VALUES ('CUST1', 'First customer')"))
-        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [Product] ([Code], [LongDescription]) VALUES ('PROD1', 'First product')"))
-        Dim lDebtorID As Long = CLng(Rows("SELECT [ID] FROM [Debtor] WHERE [DebtorNo] = 'CUST1'")(0)(0))
-        Dim lProductID As Long = CLng(Rows("SELECT [ID] FROM [Product] WHERE [Code] = 'PROD1'")(0)(0))
-
-        Dim frmPromotion As DBStructure.frmPromotionPrice = Open(Of DBStructure.frmPromotionPrice)("mnupromotionprice")
-        Assert.Contains(Ctl(Of Control)(frmPromotion, "lblCode").Text & " must not be empty", Click(frmPromotion, "btnSave"))
-        Ctl(Of Control)(frmPromotion, "txtCode").Text = "SUMMER"
-        Ctl(Of Control)(frmPromotion, "txtDescription").Text = "Summer discount"
-        Ctl(Of LANTAVIA_DX_Controls.LANTAVIA_DX_Textbox_Advanced)(frmPromotion, "txtCustomer").PopulateDetails(lDebtorID)
-        Ctl(Of LANTAVIA_DX_Controls.LANTAVIA_DX_Textbox_Advanced)(frmPromotion, "txtProduct").PopulateDetails(lProductID)
-        Ctl(Of Control)(frmPromotion, "txtDiscount").Text = "5"
-        Assert.Contains("The record has been saved.", Click(frmPromotion, "btnSave"))
-        Dim drwSaved As DataRow = Rows("SELECT * FROM [PromotionPrice]").Cast(Of DataRow).Single
-        Assert.Equal({lDebtorID, lProductID}, {CLng(drwSaved("CustomerID")), CLng(drwSaved("ProductID"))})
-
-        Dim frmAgain As DBStructure.frmPromotionPrice = Open(Of DBStructure.frmPromotionPrice)("mnupromotionprice")
-        Ctl(Of LANTAVIA_DX_Controls.LANTAVIA_DX_Textbox_Advanced)(frmAgain, "txtCode").PopulateDetails(CLng(drwSaved("ID")))
-        Assert.Equal("Summer discount", Ctl(Of Control)(frmAgain, "txtDescription").Text)
-        Assert.Equal(lDebtorID, Ctl(Of LANTAVIA_DX_Controls.LANTAVIA_DX_Textbox_Advanced)(frmAgain, "txtCustomer").ID)
-        Assert.Equal(lProductID, Ctl(Of LANTAVIA_DX_Controls.LANTAVIA_DX_Textbox_Advanced)(frmAgain, "txtProduct").ID)
-        Assert.Equal(5, Val(Ctl(Of Control)(frmAgain, "txtDiscount").Text))
-    End Sub
+    ''' <summary>The rows grid sGrid shows (blank rows left out): the texts of each row's visible cells, joined by "|".</summary>
+    Private Shared Function Shown(ByVal frmForm As Form, ByVal sGrid As String) As List(Of String)
+        Dim dgvRows As DataGridView = Ctl(Of Control)(frmForm, sGrid).Controls.OfType(Of DataGridView).Single
+        Return dgvRows.Rows.Cast(Of DataGridViewRow).Where(Function(r) Not r.IsNewRow).
+            Select(Function(r) String.Join("|", r.Cells.Cast(Of DataGridViewCell).Where(Function(c) c.Visible).Select(Function(c) c.FormattedValue.ToString))).
+            Where(Function(sRow) sRow.Replace("|", "").Trim <> "").ToList
+    End Function
 
     Private Shared Function Grid(ByVal frmForm As Form, ByVal sGrid As String) As DataView
         Return CType(Ctl(Of LANTAVIAGrid.XtraDBGrid)(frmForm, sGrid).DataSource, DataView)
     End Function
 
+    Private Shared Function IDOf(ByVal sTable As String, ByVal sCodeColumn As String, ByVal sCode As String) As Long
+        Return CLng(gtypConnection.dbcConnector.GetDataSet("SELECT [ID] FROM [" & sTable & "] WHERE [" & sCodeColumn & "] = @Code", "Table", New Hashtable From {{"@Code", sCode}}).Tables(0).Rows(0)(0))
+    End Function
+
+    ''' <summary>
+    ''' The README's price card: PRODUCT_PRICE prices a product (a PRICING_TABLE of the seeded product
+    ''' type) for a customer (the seeded CUSTOMER table, left blank for the standard price) by quantity
+    ''' breaks; customers CUST1 and CUST2 and product PROD1 as a set-up puts them in.
+    ''' </summary>
+    Private Shared Function AddPriceCard() As Long
+        Exec("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) SELECT 'PRICING_TABLE', 'PRODUCT', 'Product', [ID] FROM [Param] WHERE [Param] = 'PRICING_TABLE_TYPE_ENUM' AND [Code] = '11'")
+        Dim lCodeID As Long = Exec("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [FlagField1], [TextField3]) SELECT 'PRICING_CODE', 'PRODUCT_PRICE', 'Product prices', C.[ID], P.[ID], 1, '0' FROM [Param] AS C, [Param] AS P " &
+                                   "WHERE C.[Param] = 'PRICING_TABLE' AND C.[Code] = 'CUSTOMER' AND P.[Param] = 'PRICING_TABLE' AND P.[Code] = 'PRODUCT'")
+        Exec("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [NumField3]) SELECT 'PRICING_CODE_TABLE_FEATURES', 'PRODUCT_PRICE_CUSTOMER', 'Standard prices', @Code, [ID], 1 FROM [Param] WHERE [Param] = 'PRICING_TABLE' AND [Code] = 'CUSTOMER'",
+             New Hashtable From {{"@Code", lCodeID}})
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [Debtor] ([DebtorNo], [DebtorName], [Active]) VALUES ('CUST1', 'First customer', 1), ('CUST2', 'Second customer', 1)"))
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [Product] ([Code], [LongDescription], [Active], [PrincipalID]) VALUES ('PROD1', 'First product', 1, -1)"))
+        Return lCodeID
+    End Function
+
+    ''' <summary>Enters and saves a price of the card on the pricing screen: its customer ("": none), the product and its quantity breaks (pairs of from and per unit).</summary>
+    Private Sub EnterPrice(ByVal lCodeID As Long, ByVal sCustomer As String, ByVal ParamArray aBreaks() As Decimal)
+        Dim frmPricing As DBStructure.frmPricing = Open(Of DBStructure.frmPricing)("mnupricing_entry")
+        Box(frmPricing, "txtPricingCode").PopulateDetails(lCodeID)
+        If sCustomer <> "" Then Box(frmPricing, "txtPricingTable_1").PopulateDetails(IDOf("Debtor", "DebtorNo", sCustomer))
+        Box(frmPricing, "txtPricingTable_2").PopulateDetails(IDOf("Product", "Code", "PROD1"))
+        Dim dtvBreaks As DataView = Grid(frmPricing, "grdQtyBreak")
+        dtvBreaks.Table.Rows.Clear()
+        ' Each break runs to the next one's "from", as the grid fills it in.
+        For iBreak As Integer = 0 To aBreaks.Length - 1 Step 2
+            dtvBreaks.Table.Rows.Add(aBreaks(iBreak), If(iBreak + 2 < aBreaks.Length, aBreaks(iBreak + 2).ToString, ""), 0D, aBreaks(iBreak + 1))
+        Next
+        Assert.Contains("The record has been saved.", Click(frmPricing, "btnSave"))
+        frmPricing.Close()
+    End Sub
+
     <Fact>
-    Public Sub PriceLevel_RefusesLevelsOutOfSequence_SavesAndReloadsThem()
+    Public Sub Pricing_SavesAStandardPriceWithTwoQuantityBreaks_AndShowsItAgainToBeSavedAsNew()
+        Dim lCodeID As Long = AddPriceCard()
+        Dim frmPricing As DBStructure.frmPricing = Open(Of DBStructure.frmPricing)("mnupricing_entry")
+        Assert.Contains(Ctl(Of Control)(frmPricing, "lblPricingCode").Text & " must not be empty", Click(frmPricing, "btnSave"))
+        Box(frmPricing, "txtPricingCode").PopulateDetails(lCodeID)
+        ' The customer may be left blank (the standard price); the product may not.
+        Assert.Equal({"Customer", "Product"}, {Ctl(Of Control)(frmPricing, "lblPricingTable_1").Text, Ctl(Of Control)(frmPricing, "lblPricingTable_2").Text})
+        Assert.Contains("Product must not be empty", Click(frmPricing, "btnSave"))
+        Assert.False(Ctl(Of Control)(frmPricing, "btnSaveAsNew").Visible)
+        frmPricing.Close()
+
+        EnterPrice(lCodeID, "", 1D, 3D, 10D, 2.5D)
+        frmPricing = Open(Of DBStructure.frmPricing)("mnupricing_entry")
+        Box(frmPricing, "txtPricingCode").PopulateDetails(lCodeID)
+        Box(frmPricing, "txtPricingTable_2").PopulateDetails(IDOf("Product", "Code", "PROD1"))
+        Assert.Equal("PROD1", Box(frmPricing, "txtPricingTable_2").Text)
+        Assert.Equal({"1|10|0|3", "10||0|2.5"}, Shown(frmPricing, "grdQtyBreak"))
+        Assert.True(Ctl(Of Control)(frmPricing, "btnSaveAsNew").Visible)
+        Assert.True(Ctl(Of Control)(frmPricing, "btnBrowseEffectiveDate").Visible)
+    End Sub
+
+    <Fact>
+    Public Sub Pricing_ALimitedMaximumTakesAQuantity()
+        Dim lCodeID As Long = AddPriceCard()
+        Dim frmPricing As DBStructure.frmPricing = Open(Of DBStructure.frmPricing)("mnupricing_entry")
+        Box(frmPricing, "txtPricingCode").PopulateDetails(lCodeID)
+        Dim txtMaximumQty As LANTAVIA_DX_Controls.LANTAVIA_DX_Textbox_Advanced = Box(frmPricing, "txtMaximumQty")
+        Assert.False(txtMaximumQty.Visible)
+        Box(frmPricing, "txtMaximumQtyType").PopulateDetails(CLng(Rows("SELECT [ID] FROM [Param] WHERE [Param] = 'PRICING_MAX_VALUE_TYPE' AND [Code] = 'LIMITED'")(0)(0)))
+        Assert.True(txtMaximumQty.Visible)
+        Assert.False(txtMaximumQty.Properties.ReadOnly)
+    End Sub
+
+    <Fact>
+    Public Sub PricingListing_ListsEveryRateAsStandard_AndACustomersRateForThatCustomer()
+        Dim lCodeID As Long = AddPriceCard()
+        EnterPrice(lCodeID, "", 1D, 3D, 10D, 2.5D)
+        EnterPrice(lCodeID, "CUST1", 1D, 2.75D)
+
+        Dim frmListing As DBStructure.frmPricing_Listing = Open(Of DBStructure.frmPricing_Listing)("mnupricing_listing")
+        Assert.Equal({"PRODUCT_PRICE|Product prices"}, Shown(frmListing, "grdPricingCode"))
+        Assert.Equal({"(non specific)|(non specific)|PROD1|First product|0.00|1.00|0.00|3.00", "(non specific)|(non specific)|PROD1|First product|0.00|10.00|0.00|2.50",
+                      "CUST1|First customer|PROD1|First product|0.00|1.00|0.00|2.75"}, Shown(frmListing, "grdTables"))
+        Assert.Equal({"1.00|10.00|0.00|3.00", "10.00|0.00|0.00|2.50"}, Shown(frmListing, "grdQtyBreak"))
+
+        Ctl(Of LANTAVIA_DX_Controls.LANTAVIA_DX_RadioButton)(frmListing, "rdoCustomer").Checked = True
+        Box(frmListing, "txtPricingRef").PopulateDetails(IDOf("Debtor", "DebtorNo", "CUST1"))
+        Assert.Equal({"PRODUCT_PRICE|Product prices"}, Shown(frmListing, "grdPricingCode"))
+        ' What applies to the customer: the standard prices (a blank customer) and its own rate.
+        Assert.Equal({"PROD1|First product|0.00|1.00|0.00|3.00", "PROD1|First product|0.00|10.00|0.00|2.50", "PROD1|First product|0.00|1.00|0.00|2.75"}, Shown(frmListing, "grdTables"))
+        Box(frmListing, "txtPricingRef").PopulateDetails(IDOf("Debtor", "DebtorNo", "CUST2"))
+        Assert.Empty(Shown(frmListing, "grdPricingCode"))
+    End Sub
+
+    <Fact>
+    Public Sub PromotionPrice_SavesAPromotionForAProductAndACustomer_AndOneForTheirGroups()
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [Debtor] ([DebtorNo], [DebtorName]) VALUES ('CUST1', 'First customer')"))
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [Product] ([Code], [LongDescription]) VALUES ('PROD1', 'First product')"))
+        Dim lCustomerGroupID As Long = Exec("INSERT INTO [Param] ([Param], [Code], [Description]) VALUES ('CUSTOMER_GROUP', 'TRADE', 'Trade customers')")
+        Dim lProductGroupID As Long = Exec("INSERT INTO [Param] ([Param], [Code], [Description]) VALUES ('PRODUCT_GROUP', 'OIL', 'Oils')")
+
+        Dim frmPromotion As DBStructure.frmPromotionPrice = Open(Of DBStructure.frmPromotionPrice)("mnupromotionprice")
+        Assert.Contains(Ctl(Of Control)(frmPromotion, "lblCode").Text & " must not be empty", Click(frmPromotion, "btnSave"))
+        Assert.False(Box(frmPromotion, "txtCode").Properties.ReadOnly)
+        Box(frmPromotion, "txtCode").Text = "SUMMER"
+        Ctl(Of Control)(frmPromotion, "txtDescription").Text = "Summer discount"
+        Box(frmPromotion, "txtCustomer").PopulateDetails(IDOf("Debtor", "DebtorNo", "CUST1"))
+        Box(frmPromotion, "txtProduct").PopulateDetails(IDOf("Product", "Code", "PROD1"))
+        Ctl(Of Control)(frmPromotion, "txtDiscount").Text = "5"
+        Assert.Contains("The record has been saved.", Click(frmPromotion, "btnSave"))
+
+        Box(frmPromotion, "txtCode").Text = "TRADE"
+        Ctl(Of Control)(frmPromotion, "txtDescription").Text = "Trade oils"
+        Ctl(Of LANTAVIA_DX_Controls.LANTAVIA_DX_RadioButton)(frmPromotion, "rdoCustomerGroup").Checked = True
+        Ctl(Of LANTAVIA_DX_Controls.LANTAVIA_DX_RadioButton)(frmPromotion, "rdoProductGroup").Checked = True
+        Box(frmPromotion, "txtCustomerGroup").PopulateDetails(lCustomerGroupID)
+        Box(frmPromotion, "txtProductGroup").PopulateDetails(lProductGroupID)
+        Ctl(Of Control)(frmPromotion, "txtDiscount").Text = "10"
+        Assert.Contains("The record has been saved.", Click(frmPromotion, "btnSave"))
+
+        ' Each is shown again as it was saved; a group's exclusions stand apart from the lines of several customers.
+        Dim frmAgain As DBStructure.frmPromotionPrice = Open(Of DBStructure.frmPromotionPrice)("mnupromotionprice")
+        Box(frmAgain, "txtCode").PopulateDetails(IDOf("PromotionPrice", "Code", "SUMMER"))
+        Assert.Equal({"Summer discount", "CUST1", "PROD1", "5"}, {"txtDescription", "txtCustomer", "txtProduct", "txtDiscount"}.Select(Function(s) Ctl(Of Control)(frmAgain, s).Text.Replace(".00", "")))
+        Box(frmAgain, "txtCode").PopulateDetails(IDOf("PromotionPrice", "Code", "TRADE"))
+        Assert.Equal({"Trade oils", "TRADE", "OIL", "10"}, {"txtDescription", "txtCustomerGroup", "txtProductGroup", "txtDiscount"}.Select(Function(s) Ctl(Of Control)(frmAgain, s).Text.Replace(".00", "")))
+        Assert.True(Ctl(Of Control)(frmAgain, "grpCustExclusions").Visible)
+        Ctl(Of LANTAVIA_DX_Controls.LANTAVIA_DX_RadioButton)(frmAgain, "rdoMultiCustomer").Checked = True
+        Assert.Equal({True, False}, {Ctl(Of Control)(frmAgain, "grpCustomers").Visible, Ctl(Of Control)(frmAgain, "grpCustExclusions").Visible})
+    End Sub
+
+    <Fact>
+    Public Sub PriceLevel_RefusesLevelsOutOfSequence_SavesAndShowsThem()
         Dim frmLevels As DBStructure.frmPriceLevel = Open(Of DBStructure.frmPriceLevel)("mnupricelevel")
         Dim dtbLevels As DataTable = Grid(frmLevels, "grdPriceLevel").Table
         ' The seeded MAX_PRICE_LEVEL preference (group PRICE_LEVEL) gives a new database its blank row to type in.
@@ -175,41 +250,42 @@ Public Class PricingTests
         drwTrade("DiscountLevel") = 2
         Assert.Contains("The record has been saved.", Click(frmLevels, "btnSave"))
         Dim frmAgain As DBStructure.frmPriceLevel = Open(Of DBStructure.frmPriceLevel)("mnupricelevel")
-        Assert.Equal({"RETAIL:1", "TRADE:2"}, Grid(frmAgain, "grdPriceLevel").Cast(Of DataRowView).Where(Function(r) r("Code").ToString <> "").Select(Function(r) r("Code").ToString & ":" & r("DiscountLevel").ToString))
+        Assert.Equal({"RETAIL|Retail|1|0.00|0.00", "TRADE|Trade|2|10.00|0.00"}, Shown(frmAgain, "grdPriceLevel"))
     End Sub
 
     <Fact>
-    Public Sub PricingMethodPriority_RefusesAGapInThePriorities_SavesAndReloadsThem()
-        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID]) VALUES ('CONTRACT', 'Contract price', 1, 1), ('LEVEL', 'Price level', 2, 2)"))
+    Public Sub PricingMethodPriority_ListsTheSeededMethods_RefusesAGap_SavesAnotherOrder()
         Dim frmPriority As DBStructure.frmPricingMethodPriority = Open(Of DBStructure.frmPricingMethodPriority)("mnupricingmethodpriority_edit")
-        Dim dtvPriority As DataView = Grid(frmPriority, "grdPricingMethodPriority")
-        Assert.Equal(2, dtvPriority.Count)
-        dtvPriority(0)("Priority") = 4
+        Assert.Equal(19, Shown(frmPriority, "grdPricingMethodPriority").Count)
+        Assert.StartsWith("LIST_PRICE|List price|1", Shown(frmPriority, "grdPricingMethodPriority")(0))
+        Grid(frmPriority, "grdPricingMethodPriority").Table.Select("[Code] = 'LIST_PRICE'")(0)("Priority") = 21
         Assert.Contains("The priorities must be numbered in sequence, without gaps.", Click(frmPriority, "btnSave"))
         ' Mono's DataView does not re-sort rows changed under the Sort that the refusal left set: a new screen.
         frmPriority.Close()
         frmPriority = Open(Of DBStructure.frmPricingMethodPriority)("mnupricingmethodpriority_edit")
-        dtvPriority = Grid(frmPriority, "grdPricingMethodPriority")
-        dtvPriority.Table.Select("[Code] = 'CONTRACT'")(0)("Priority") = 2
-        dtvPriority.Table.Select("[Code] = 'LEVEL'")(0)("Priority") = 1
+        Dim dtbPriority As DataTable = Grid(frmPriority, "grdPricingMethodPriority").Table
+        dtbPriority.Select("[Code] = 'LIST_PRICE'")(0)("Priority") = 2
+        dtbPriority.Select("[Code] = 'PRICE_LEVEL'")(0)("Priority") = 1
         Assert.Contains("The record has been saved.", Click(frmPriority, "btnSave"))
-        Assert.Equal({"LEVEL", "CONTRACT"}, Rows("SELECT [Code] FROM [PricingMethodPriority] ORDER BY [Priority]").Cast(Of DataRow).Select(Function(r) r(0).ToString))
+        frmPriority.Close()
+        Dim lstShown As List(Of String) = Shown(Open(Of DBStructure.frmPricingMethodPriority)("mnupricingmethodpriority_edit"), "grdPricingMethodPriority")
+        Assert.Equal({"PRICE_LEVEL", "LIST_PRICE"}, lstShown.Take(2).Select(Function(sRow) sRow.Split("|"c)(0)))
     End Sub
 
     <Fact>
-    Public Sub Rounding_RefusesADigitWithoutDirection_SavesAndReloadsTheRules()
-        Dim lUpID As Long = Exec("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('ROUNDING_DIRECTION', 'UP', 'Up', @Up)", New Hashtable From {{"@Up", CInt(enumRoundingDirection.Up)}})
+    Public Sub Rounding_RefusesADigitWithoutDirection_SavesAndShowsTheRules()
+        Dim lUpID As Long = CLng(Rows("SELECT [ID] FROM [Param] WHERE [Param] = 'ROUNDING_DIRECTION' AND [NumField1] = " & CInt(enumRoundingDirection.Up))(0)(0))
         Dim frmRounding As DBStructure.frmRounding = Open(Of DBStructure.frmRounding)("mnurounding")
         Dim dtvRounding As DataView = Grid(frmRounding, "grdRounding")
         Assert.Contains("Please choose a rounding direction for every digit.", Click(frmRounding, "btnSave"))
         For Each drvDigit As DataRowView In dtvRounding
             drvDigit("DirectionID") = lUpID
-            drvDigit("DirectionCode") = "UP"
+            drvDigit("DirectionCode") = "Up"
             drvDigit("NearestValue") = If(CInt(drvDigit("Digit")) < 5, 0, 10)
         Next
         Assert.Contains("The record has been saved.", Click(frmRounding, "btnSave"))
-        Dim frmAgain As DBStructure.frmRounding = Open(Of DBStructure.frmRounding)("mnurounding")
-        Assert.Equal(Enumerable.Range(0, 10).Select(Function(i) i & ":UP:" & If(i < 5, 0, 10)), Grid(frmAgain, "grdRounding").Cast(Of DataRowView).Take(10).Select(Function(r) r("Digit").ToString & ":" & r("DirectionCode").ToString & ":" & r("NearestValue").ToString))
+        Dim lstShown As List(Of String) = Shown(Open(Of DBStructure.frmRounding)("mnurounding"), "grdRounding")
+        Assert.Equal({"0|Up|0", "9|Up|10"}, {lstShown(0), lstShown(9)})
     End Sub
 
     <Fact>
@@ -225,31 +301,50 @@ Public Class PricingTests
     End Sub
 
     <Fact>
-    Public Sub ClientPreferences_SaveAGroupsDefaults_AndShowThemAgain()
-        Dim lGroupID As Long = Exec("INSERT INTO [Param] ([Param], [Code], [Description]) VALUES ('CLIENT_PREFERENCES_GROUPNAME', 'ROUNDING', 'Rounding')")
-        Exec("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField1], [FlagField1], [FlagField2], [FlagField3], [LastUpdated]) VALUES ('CLIENT_PREFERENCES_FIELDS', 'ROUND_DIGITS', 'Rounding digits', @Group, '', 1, 0, 0, @Now)",
-             New Hashtable From {{"@Group", lGroupID}, {"@Now", Now}})
+    Public Sub ClientPreferences_TheSeededPricingGroupIsSetByAnAdminAndAUser_AndListedWithItsValues()
+        Dim lGroupID As Long = CLng(Rows("SELECT [ID] FROM [Param] WHERE [Param] = 'CLIENT_PREFERENCES_GROUPNAME' AND [Code] = 'PRICING'")(0)(0))
         Dim actGroup As Action(Of DBStructure.frmClientPreferences) = Sub(frm)
                                                                           frm.Mode = enumFormOpeningMode.Edit
                                                                           frm.GroupNameID = lGroupID
-                                                                          frm.GroupName = "ROUNDING"
+                                                                          frm.GroupName = "PRICING"
                                                                       End Sub
+        Dim lYesID As Long = clsYesNo(YesNoType.Yes)
         Dim frmPrefs As DBStructure.frmClientPreferences = Open("mnuclientpreferences", actGroup)
-        Ctl(Of Control)(frmPrefs, "txtDefault_ROUND_DIGITS").Text = "2"
+        Assert.Equal("No", Box(frmPrefs, "txtDefault_SHOW_PRICING_COMMENTS").Text)
+        Box(frmPrefs, "txtDefault_SHOW_PRICING_COMMENTS").PopulateDetails(lYesID)
         Assert.Contains("The record has been saved.", Click(frmPrefs, "btnSave"))
         frmPrefs.Close()
-        Assert.Equal("2", Open("mnuclientpreferences", actGroup).Controls.Find("txtDefault_ROUND_DIGITS", True)(0).Text)
+        Assert.Equal("Yes", Box(Open("mnuclientpreferences", actGroup), "txtDefault_SHOW_PRICING_COMMENTS").Text)
+        ' The pricing screen keeps a price's comments once the preference is Yes.
+        Assert.True(Ctl(Of Control)(Open(Of DBStructure.frmPricing)("mnupricing_entry"), "txtComments").Visible)
 
-        ' The user's screen lists the fields users may set (FlagField1) and saves them the same way.
+        ' The user's screen lists the seeded fields users may set and saves them the same way.
         Dim frmUser As DBStructure.frmClientPreferencesUser = Open(Of DBStructure.frmClientPreferencesUser)("mnuclientpreferencesuser_edit")
-        Assert.Equal("2", Ctl(Of Control)(frmUser, "txtDefault_ROUND_DIGITS").Text)
-        Ctl(Of Control)(frmUser, "txtDefault_ROUND_DIGITS").Text = "3"
+        Assert.Equal({"Yes", "No"}, {Box(frmUser, "txtDefault_SHOW_PRICING_COMMENTS").Text, Box(frmUser, "txtDefault_SHOW_PRICES_INCLUDING_GST").Text})
+        Box(frmUser, "txtDefault_SHOW_PRICES_INCLUDING_GST").PopulateDetails(lYesID)
         Assert.Contains("The record has been saved.", Click(frmUser, "btnSave"))
-        Assert.Equal({3L}, Rows("SELECT [DefaultID] FROM [ClientPreferences] WHERE [FieldName] = 'ROUND_DIGITS'").Cast(Of DataRow).Select(Function(r) CLng(r(0))))
 
-        ' The values listing shows every saved preference with its group.
         Dim frmValues As DBStructure.frmClientPrefValuesListing = Open(Of DBStructure.frmClientPrefValuesListing)("mnuclientprefvalues_listing")
-        Assert.Equal({"MAX_PRICE_LEVEL:PRICE_LEVEL:Maximum number of price levels", "ROUND_DIGITS:ROUNDING:Rounding digits"}, Grid(frmValues, "dgListing").Cast(Of DataRowView).Select(Function(r) r("FieldName").ToString & ":" & r("GroupNameCode").ToString & ":" & r("Description").ToString))
+        Assert.Contains("SHOW_PRICES_INCLUDING_GST|PRICING|Show price level prices including tax|Yes|Yes", Shown(frmValues, "dgListing"))
+        Assert.Contains("SHOW_PRICING_COMMENTS|PRICING|Show the comments of a price|Yes|Yes", Shown(frmValues, "dgListing"))
+    End Sub
+
+    Private Shared Function clsYesNo(ByVal eValue As YesNoType) As Long
+        Return CLng(Rows("SELECT [ID] FROM [Param] WHERE [Param] = 'YESNO' AND [NumField1] = " & CInt(eValue))(0)(0))
+    End Function
+
+    <Fact>
+    Public Sub LogViewer_OpensOnTodaysEntries_AndFiltersByTheDatesChosen()
+        Dim prcLog As New LogSystem.Processor
+        prcLog.WriteSystemLog(LogSystem.eLogType.WarningLog, "PricingTests", "today's entry")
+        Dim frmLog As Form = Open(Of Form)("mnulogviewer")
+        Dim lvwListing As ListView = Ctl(Of ListView)(frmLog, "lvwListing")
+        Dim fnShown = Function() lvwListing.Items.Cast(Of ListViewItem).SelectMany(Function(itm) itm.SubItems.Cast(Of ListViewItem.ListViewSubItem)).Select(Function(sub_) sub_.Text).ToList
+        Assert.Contains("today's entry", fnShown())
+        Dim dtpFrom As DateTimePicker = Ctl(Of DateTimePicker)(frmLog, "dtpFrom")
+        Assert.True(dtpFrom.Visible)
+        dtpFrom.Value = Today.AddDays(1)
+        Assert.DoesNotContain("today's entry", fnShown())
     End Sub
 
     <Fact>
@@ -289,51 +384,31 @@ Public Class PricingTests
     End Sub
 
     <Fact>
-    Public Sub ProductPriceLevels_ListsTheSaleableUnits_SavesTheirPrices_AndListsThemAgain()
-        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [PriceLevel] ([Code], [Description], [DiscountLevel]) VALUES ('RETAIL', 'Retail', 1)"))
+    Public Sub ProductPriceLevels_SavesAProductsPricesAtTwoLevels_AndListsThemAgain()
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [PriceLevel] ([Code], [Description], [DiscountLevel]) VALUES ('RETAIL', 'Retail', 1), ('TRADE', 'Trade', 2)"))
         Dim lUnitID As Long = Exec("INSERT INTO [Param] ([Param], [Code], [Description]) VALUES ('UNIT_OF_MEASURE', 'EA', 'Each')")
         Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [Product] ([PrincipalID], [Code], [LongDescription], [Sales_UOMID]) VALUES (@Principal, 'PROD1', 'First product', @Unit)",
                                                         New Hashtable From {{"@Unit", lUnitID}, {"@Principal", CLng(e_IMS_PrincipalID.IMS_PrincipalID)}}))
         Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [ProdAltUOM] ([ProductID], [UOMID], [ConversionQty], [Saleable]) SELECT [ID], @Unit, 1, 1 FROM [Product]", New Hashtable From {{"@Unit", lUnitID}}))
-        Dim sLevelID As String = Rows("SELECT [ID] FROM [PriceLevel]")(0)(0).ToString
 
         Dim frmLevels As DBStructure.frmProductPriceLevels = Open(Of DBStructure.frmProductPriceLevels)("mnuproductpricelevels_entry")
         Click(frmLevels, "btnListProducts")
         Dim dtvPrices As DataView = Grid(frmLevels, "grdPriceLevel")
-        Assert.Equal("PROD1", dtvPrices.Cast(Of DataRowView).Single()("ProductCode").ToString)
-        dtvPrices(0)(sLevelID) = 9.95D
+        dtvPrices(0)(IDOf("PriceLevel", "Code", "RETAIL").ToString) = 9.95D
+        dtvPrices(0)(IDOf("PriceLevel", "Code", "TRADE").ToString) = 8.5D
         Assert.True(ClickAnswering(frmLevels, "btnSave", "Yes"))
-        Assert.Equal(9.95, CDbl(Rows("SELECT [Price] FROM [ProductPriceLevel]")(0)(0)), 4)
 
         Dim frmAgain As DBStructure.frmProductPriceLevels = Open(Of DBStructure.frmProductPriceLevels)("mnuproductpricelevels_entry")
         Click(frmAgain, "btnListProducts")
-        Assert.Equal(9.95, CDbl(Grid(frmAgain, "grdPriceLevel")(0)(sLevelID)), 4)
+        Assert.Equal({"PROD1|First product||EA|" & Today.ToString("dd/MM/yyyy") & "|0.000000|0.000000|9.950000|8.500000"}, Shown(frmAgain, "grdPriceLevel"))
 
         ' The listing of one product's unit shows its price at each level.
         Dim frmListing As DBStructure.frmProductPriceLevelsListing = Open(Of DBStructure.frmProductPriceLevelsListing)("mnuproductpricelevels_listing", Sub(frm)
-                                                                                                                                                   frm.ProductID = CLng(Rows("SELECT [ID] FROM [Product]")(0)(0))
+                                                                                                                                                   frm.ProductID = IDOf("Product", "Code", "PROD1")
                                                                                                                                                    frm.UOMID = lUnitID
                                                                                                                                                    frm.EffectiveDate = Now
                                                                                                                                                End Sub)
-        Assert.Equal({"RETAIL:9.95"}, Grid(frmListing, "dgListing").Cast(Of DataRowView).Select(Function(r) r("Code").ToString & ":" & CDbl(r("Price")).ToString))
-    End Sub
-
-    <Fact>
-    Public Sub PricingListing_ListsTheUsedCodes_TheirKeys_DatesAndQuantityBreaks()
-        Dim lCustomerID As Long
-        Dim lCodeID As Long = AddCustomerPricingCode(lCustomerID)
-        Dim htbKeys As New Hashtable From {{"@Code", lCodeID}, {"@Customer", lCustomerID}, {"@Table", CLng(Rows("SELECT [ID] FROM [Param] WHERE [Param] = 'PRICING_TABLE'")(0)(0))}, {"@Type", CInt(enumPricingType.TMS_Pricing)}, {"@Date", Today.AddDays(-1)}}
-        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [PricingHeader] ([PricingCodeID], [PricingTableTypeID_1], [PricingTableID_1], [PricingTypeID]) VALUES (@Code, @Table, @Customer, @Type)", htbKeys))
-        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [PricingEffectiveDate] ([PricingHeaderID], [EffectiveDate], [FixedValue]) SELECT [ID], @Date, 12.5 FROM [PricingHeader]", htbKeys))
-        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [PricingQuantityBreak] ([PricingEffectiveDateID], [QtyFrom], [QtyTo], [ValuePerUnit]) SELECT [ID], 1, 10, 3 FROM [PricingEffectiveDate]"))
-        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [PricingQuantityBreak] ([PricingEffectiveDateID], [QtyFrom], [QtyTo], [ValuePerUnit]) SELECT [ID], 10, 0, 2.5 FROM [PricingEffectiveDate]"))
-
-        Dim frmListing As DBStructure.frmPricing_Listing = Open(Of DBStructure.frmPricing_Listing)("mnupricing_listing")
-        Dim fnShown = Function(sGrid As String) String.Join(";", Grid(frmListing, sGrid).Cast(Of DataRowView).Select(Function(r) String.Join(",", r.Row.ItemArray.Select(Function(o) o.ToString))))
-        Assert.Contains("CUSTRATE", fnShown("grdPricingCode"))
-        Assert.Contains("CUST1", fnShown("grdTables"))
-        Assert.Contains("12.5", fnShown("grdEffectiveDate"))
-        Assert.Equal(2, Grid(frmListing, "grdQtyBreak").Count)
+        Assert.Equal({"RETAIL|Retail|9.95|" & Today.ToString("dd/MM/yyyy"), "TRADE|Trade|8.50|" & Today.ToString("dd/MM/yyyy")}, Shown(frmListing, "dgListing"))
     End Sub
 
 End Class
