@@ -29,19 +29,20 @@ Public Class PrintPreview
 
 #Region "Preview"
 
+    ''' <summary>
+    ''' Shows the pages in frmPrintPreview, whose buttons print them (the printer picked in the print
+    ''' dialog) or export them to PDF (see ExportPDF).
+    ''' </summary>
     Public Sub PrintPreview(ByVal sPages() As String, ByVal oParent As Object, ByVal dicImages As IDictionary, Optional ByVal typOptions As PrintingOptions = Nothing)
         Try
             If _bSilent OrElse sPages Is Nothing OrElse sPages.Length = 0 Then Exit Sub
             If EditingMode Then sPages = EditPages(sPages, TryCast(oParent, IWin32Window))
-            Using pdcDocument As PrintDocument = CreateDocument(sPages, dicImages, Nothing), dlgPreview As New PrintPreviewDialog
-                dlgPreview.Document = pdcDocument
-                dlgPreview.Text = If(typOptions IsNot Nothing AndAlso typOptions.ExportOptions.Filename <> "", typOptions.ExportOptions.Filename, "Print Preview")
-                dlgPreview.WindowState = FormWindowState.Maximized
+            Using frmPreview As New frmPrintPreview(Me, sPages, dicImages, typOptions)
                 Dim wndOwner As IWin32Window = TryCast(oParent, IWin32Window)
                 If wndOwner IsNot Nothing Then
-                    dlgPreview.ShowDialog(wndOwner)
+                    frmPreview.ShowDialog(wndOwner)
                 Else
-                    dlgPreview.ShowDialog()
+                    frmPreview.ShowDialog()
                 End If
             End Using
         Catch ex As Exception
@@ -131,6 +132,31 @@ Public Class PrintPreview
         PrintToPDF(sPathAndFile, ReportPages(sReportXML, dtsReport), oParent, dicImages)
     End Sub
 
+    ''' <summary>
+    ''' The preview's export: writes the pages as a PDF named by typOptions.ExportOptions (Filename in
+    ''' FilePath; the preview's title and the time in the user's documents when they are not given),
+    ''' asking first with a Save As dialog when ShowSaveAsDialogBeforeExport is set. Returns the file
+    ''' written, "" when the user cancelled or it failed.
+    ''' </summary>
+    Friend Function ExportPDF(ByVal sPages() As String, ByVal dicImages As IDictionary, ByVal typOptions As PrintingOptions, ByVal sTitle As String, ByVal wndOwner As IWin32Window) As String
+        Dim typExport As PrintingOptions.ExportSettings = If(typOptions, New PrintingOptions).ExportOptions
+        Dim sFolder As String = If(typExport.FilePath, "")
+        If sFolder = "" Then sFolder = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)
+        Dim sFile As String = If(typExport.Filename, "")
+        If sFile = "" Then sFile = sTitle & " " & Now.ToString("yyyyMMdd HHmmss")
+        If Not sFile.EndsWith(".pdf", StringComparison.OrdinalIgnoreCase) Then sFile &= ".pdf"
+        Dim sPathAndFile As String = Path.Combine(sFolder, sFile)
+        If typExport.ShowSaveAsDialogBeforeExport Then
+            Using dlgSave As New SaveFileDialog With {.InitialDirectory = sFolder, .FileName = sFile, .Filter = "PDF (*.pdf)|*.pdf"}
+                If dlgSave.ShowDialog(wndOwner) <> DialogResult.OK Then Return ""
+                sPathAndFile = dlgSave.FileName
+            End Using
+        End If
+        ErrorException = Nothing
+        PrintToPDF(sPathAndFile, sPages, wndOwner, dicImages, typOptions)
+        Return If(ErrorException Is Nothing, sPathAndFile, "")
+    End Function
+
     Public Function PrintToStream(ByVal eType As EnumExportType, ByVal sPages() As String, ByVal oParent As Object, ByVal dicImages As IDictionary, ByVal typOptions As PrintingOptions) As MemoryStream
         Dim mstResult As New MemoryStream
         PrintTo(eType, sPages, oParent, dicImages, "", mstResult, typOptions)
@@ -217,9 +243,8 @@ Public Class PrintPreview
         Return pdcDocument
     End Function
 
-    ''' <summary>An A4 page drawn at 150 dots an inch.</summary>
-    Private Function RenderPage(ByVal sPage As String, ByVal dicImages As IDictionary) As Bitmap
-        Const iDPI As Integer = 150
+    ''' <summary>An A4 page drawn at iDPI dots an inch (150 unless given).</summary>
+    Friend Function RenderPage(ByVal sPage As String, ByVal dicImages As IDictionary, Optional ByVal iDPI As Integer = 150) As Bitmap
         Dim bmpPage As New Bitmap(CInt(210 / 25.4 * iDPI), CInt(297 / 25.4 * iDPI))
         bmpPage.SetResolution(iDPI, iDPI)
         Using g As Graphics = Graphics.FromImage(bmpPage)
@@ -229,18 +254,15 @@ Public Class PrintPreview
         Return bmpPage
     End Function
 
+    ''' <summary>A4 pages with their texts written as texts.</summary>
     Private Sub WritePDF(ByVal sPages() As String, ByVal dicImages As IDictionary, ByVal stmTarget As Stream)
         Using pdfDocument As New PdfSharp.Pdf.PdfDocument
             For Each sPage As String In sPages
                 Dim pdfPage As PdfSharp.Pdf.PdfPage = pdfDocument.AddPage()
                 pdfPage.Width = PdfSharp.Drawing.XUnit.FromMillimeter(210)
                 pdfPage.Height = PdfSharp.Drawing.XUnit.FromMillimeter(297)
-                Using bmpPage As Bitmap = RenderPage(sPage, dicImages), mstImage As New MemoryStream
-                    bmpPage.Save(mstImage, Imaging.ImageFormat.Png)
-                    mstImage.Position = 0
-                    Using xgrPage As PdfSharp.Drawing.XGraphics = PdfSharp.Drawing.XGraphics.FromPdfPage(pdfPage), ximPage As PdfSharp.Drawing.XImage = PdfSharp.Drawing.XImage.FromStream(mstImage)
-                        xgrPage.DrawImage(ximPage, 0, 0, pdfPage.Width.Point, pdfPage.Height.Point)
-                    End Using
+                Using xgrPage As PdfSharp.Drawing.XGraphics = PdfSharp.Drawing.XGraphics.FromPdfPage(pdfPage)
+                    PageRenderer.DrawPage(xgrPage, sPage, dicImages, WatermarkText)
                 End Using
             Next
             pdfDocument.Save(stmTarget, False)
