@@ -16,9 +16,8 @@ Friend Class PageRenderer
     ' One of the two is set
     Private ReadOnly _g As Graphics
     Private ReadOnly _xgr As XGraphics
-    ' Units a millimetre: device pixels on a Graphics (everything is drawn in pixels there: text
-    ' placed on a millimetre page unit lands in the wrong place under Mono's GDI+), points on a PDF
-    ' page.
+    ' Units a millimetre: device pixels (or a printer's points) on a Graphics, where text placed on a
+    ' millimetre page unit lands in the wrong place under Mono's GDI+; points on a PDF page.
     Private ReadOnly _sngX As Single
     Private ReadOnly _sngY As Single
 
@@ -35,10 +34,14 @@ Friend Class PageRenderer
         _sngY = sngY
     End Sub
 
-    Friend Shared Sub DrawPage(ByVal g As Graphics, ByVal sPage As String, ByVal dicImages As IDictionary, ByVal sWatermark As String)
-        g.PageUnit = GraphicsUnit.Pixel
+    ''' <summary>
+    ''' Draws in pixels on a bitmap or screen; a printer's page is drawn in points (eUnit), the one unit
+    ''' in which Mono's printing places texts where the shapes go.
+    ''' </summary>
+    Friend Shared Sub DrawPage(ByVal g As Graphics, ByVal sPage As String, ByVal dicImages As IDictionary, ByVal sWatermark As String, Optional ByVal eUnit As GraphicsUnit = GraphicsUnit.Pixel)
+        g.PageUnit = eUnit
         g.SmoothingMode = SmoothingMode.AntiAlias
-        Dim pgrPage As New PageRenderer(g, Nothing, CSng(g.DpiX / 25.4), CSng(g.DpiY / 25.4))
+        Dim pgrPage As New PageRenderer(g, Nothing, CSng(If(eUnit = GraphicsUnit.Point, 72, g.DpiX) / 25.4), CSng(If(eUnit = GraphicsUnit.Point, 72, g.DpiY) / 25.4))
         Dim stgState As GraphicsState = g.Save()
         g.TranslateTransform(CSng(PrintingMargin.Left) * pgrPage._sngX, CSng(PrintingMargin.Top) * pgrPage._sngY)
         pgrPage.DrawContent(sPage, dicImages)

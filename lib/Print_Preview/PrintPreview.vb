@@ -3,8 +3,8 @@ Imports System.IO
 
 ''' <summary>
 ''' Shows, prints and exports printouts. A printout is an array of pages (see PageRenderer) or a
-''' report: its XML with %Column% markers filled from each row of the report's first table (one
-''' page a row). Errors are kept in ErrorException for the caller; unless SuppressErrors is set
+''' report: its XML with %Column% markers filled from the rows of the report's first table (see
+''' ReportPages). Errors are kept in ErrorException for the caller; unless SuppressErrors is set
 ''' they are also shown.
 ''' </summary>
 Public Class PrintPreview
@@ -236,7 +236,7 @@ Public Class PrintPreview
         Dim iNextPage As Integer = 0
         AddHandler pdcDocument.BeginPrint, Sub(sender As Object, e As PrintEventArgs) iNextPage = 0
         AddHandler pdcDocument.PrintPage, Sub(sender As Object, e As PrintPageEventArgs)
-                                              PageRenderer.DrawPage(e.Graphics, sPages(iNextPage), dicImages, WatermarkText)
+                                              PageRenderer.DrawPage(e.Graphics, sPages(iNextPage), dicImages, WatermarkText, GraphicsUnit.Point)
                                               iNextPage += 1
                                               e.HasMorePages = iNextPage < sPages.Length
                                           End Sub
@@ -269,22 +269,62 @@ Public Class PrintPreview
         End Using
     End Sub
 
-    ''' <summary>One page a row of the report's first table, its %Column% markers filled from the row.</summary>
+    ''' <summary>
+    ''' The pages of a report, its %Column% markers filled from the rows of its first table. A report
+    ''' whose root holds a BODY is a list: each page holds the rest of the report (its HEADER and FOOTER,
+    ''' filled from the page's first row) and the BODY once a row, each row lower by the BODY's HEIGHT
+    ''' (5 mm when it has none), as many rows as fit above the FOOTER; with no rows it is one page, its
+    ''' markers blank. Any other report is one page a row.
+    ''' </summary>
     Private Shared Function ReportPages(ByVal sReportXML As String, ByVal dtsReport As DataSet) As String()
         Dim lstPages As New List(Of String)
-        If dtsReport IsNot Nothing AndAlso dtsReport.Tables.Count > 0 AndAlso dtsReport.Tables(0).Rows.Count > 0 Then
-            Dim dtbRows As DataTable = dtsReport.Tables(0)
-            For Each drwRow As DataRow In dtbRows.Rows
-                Dim sPage As String = sReportXML
-                For Each dclColumn As DataColumn In dtbRows.Columns
-                    sPage = Replace(sPage, "%" & dclColumn.ColumnName & "%", Security.SecurityElement.Escape(drwRow(dclColumn).ToString), , , CompareMethod.Text)
-                Next
-                lstPages.Add(sPage)
+        If dtsReport Is Nothing OrElse dtsReport.Tables.Count = 0 Then Return {sReportXML}
+        Dim drwRows() As DataRow = dtsReport.Tables(0).Select()
+        Dim xmlReport As Xml.XmlDocument = PageRenderer.LoadPage(sReportXML)
+        Dim xmlBody As Xml.XmlElement = xmlReport.DocumentElement("BODY")
+        If xmlBody Is Nothing Then
+            If drwRows.Length = 0 Then Return {sReportXML}
+            For Each drwRow As DataRow In drwRows
+                lstPages.Add(FillMarkers(sReportXML, drwRow))
             Next
-        Else
-            lstPages.Add(sReportXML)
+            Return lstPages.ToArray
         End If
+        If drwRows.Length = 0 Then
+            xmlBody.RemoveAll()
+            Return {FillMarkers(xmlReport.OuterXml, dtsReport.Tables(0).NewRow)}
+        End If
+        Dim sngRowHeight As Single = If(xmlBody.GetAttribute("HEIGHT") <> "", CSng(Val(xmlBody.GetAttribute("HEIGHT"))), 5)
+        Dim sngFooterTop As Single = If(xmlReport.DocumentElement("FOOTER") Is Nothing, CSng(297 - PrintingMargin.Top - PrintingMargin.Bottom), TopOf(xmlReport.DocumentElement("FOOTER"), 297))
+        Dim iRowsPerPage As Integer = Math.Max(1, CInt(Math.Floor((sngFooterTop - TopOf(xmlBody, 0)) / sngRowHeight)))
+        Dim sBody As String = xmlBody.InnerXml
+        For iFirst As Integer = 0 To drwRows.Length - 1 Step iRowsPerPage
+            xmlBody.RemoveAll()
+            For iRow As Integer = iFirst To Math.Min(iFirst + iRowsPerPage, drwRows.Length) - 1
+                Dim xmlRow As Xml.XmlElement = xmlReport.CreateElement("ROW")
+                xmlRow.InnerXml = FillMarkers(sBody, drwRows(iRow))
+                For Each xmlAttribute As Xml.XmlAttribute In xmlRow.SelectNodes("descendant::*/@*")
+                    If Array.IndexOf({"Y", "Y1", "Y2", "TOP"}, xmlAttribute.Name.ToUpperInvariant) >= 0 Then
+                        xmlAttribute.Value = (Val(xmlAttribute.Value) + (iRow - iFirst) * sngRowHeight).ToString(Globalization.CultureInfo.InvariantCulture)
+                    End If
+                Next
+                xmlBody.AppendChild(xmlRow)
+            Next
+            lstPages.Add(FillMarkers(xmlReport.OuterXml, drwRows(iFirst)))
+        Next
         Return lstPages.ToArray
+    End Function
+
+    Private Shared Function FillMarkers(ByVal sXML As String, ByVal drwRow As DataRow) As String
+        For Each dclColumn As DataColumn In drwRow.Table.Columns
+            sXML = Replace(sXML, "%" & dclColumn.ColumnName & "%", Security.SecurityElement.Escape(drwRow(dclColumn).ToString), , , CompareMethod.Text)
+        Next
+        Return sXML
+    End Function
+
+    ''' <summary>The least Y of the elements the section holds, sngDefault when none has one (millimetres).</summary>
+    Private Shared Function TopOf(ByVal xmlSection As Xml.XmlElement, ByVal sngDefault As Single) As Single
+        Dim lstTops As List(Of Single) = xmlSection.SelectNodes("descendant::*/@Y").Cast(Of Xml.XmlAttribute).Select(Function(xmlY) CSng(Val(xmlY.Value))).ToList
+        Return If(lstTops.Count > 0, lstTops.Min, sngDefault)
     End Function
 
     Private Shared Function MultiplePages(ByVal typPrintInfo As LANTAVIA.Entities.cls_PrintingInfo_Multiple, ByRef dicImages As Hashtable) As String()

@@ -66,10 +66,12 @@ Public Class PriceListPrintTests
         End Using
         Assert.StartsWith("Exported to ", sStatus)
         Dim sPDF As String = sStatus.Substring("Exported to ".Length)
-        ' The texts the PDF's pages write
+        ' The texts the PDF's pages write: the list's one page
         Dim lstTexts As New List(Of String)
+        Dim iPages As Integer = 0
         Try
             Using pdfDocument As PdfSharp.Pdf.PdfDocument = PdfSharp.Pdf.IO.PdfReader.Open(sPDF, PdfSharp.Pdf.IO.PdfDocumentOpenMode.Import)
+                iPages = pdfDocument.PageCount
                 For Each pdfPage As PdfSharp.Pdf.PdfPage In pdfDocument.Pages
                     Dim acnRead As Action(Of PdfSharp.Pdf.Content.Objects.CObject) = Nothing
                     acnRead = Sub(cobItem)
@@ -83,6 +85,7 @@ Public Class PriceListPrintTests
         Finally
             File.Delete(sPDF)
         End Try
+        Assert.Equal(1, iPages)
         Assert.Contains("Northside Traders", String.Join(" ", lstTexts))
         Assert.Equal({"PRD01", "PRD02"}, lstTexts.Where(Function(sText) sText.StartsWith("PRD")))
         Assert.Contains(lstTexts, Function(sText) Val(sText) = 11.5)
