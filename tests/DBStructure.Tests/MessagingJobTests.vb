@@ -13,7 +13,7 @@ Public Class MessagingJobTests
 
     ''' <summary>
     ''' A database of its own per test (004 caches parameters by database name), the seed user logged
-    ''' in, the e-mail log's set-up (parameter lists) and a debtor with two addresses.
+    ''' in (the e-mail log's lists and number series come from the seed) and a debtor with two addresses.
     ''' </summary>
     Public Sub New()
         Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
@@ -30,18 +30,6 @@ Public Class MessagingJobTests
         Assert.True(gsecSecurity.Login("admin", "admin", False))
 
         With gtypConnection.dbcConnector
-            Dim sParam As String = "INSERT INTO [Param] ([Param], [Code], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES (@Param, @Code, @NumField1, @NumField2, @TextField1, @TextField2, @TextField3)"
-            For Each oRow As Object() In {New Object() {"AUTO_NUMBER", "EMAIL_LOG_HEADER", 6, 1, "EmailLogHeader", "RunningNo", "EL"},
-                                          New Object() {"EMAILLOG_RUN_TYPE", "DOCUMENT_TEMPLATE", CInt(EnumEmailLogRunType.DocumentTemplate), 0, "", "", ""},
-                                          New Object() {"EMAILLOGDETAIL_RUN_TYPE", "DOCUMENT_TEMPLATE", CInt(EnumEmailLogDetailRunType.DocumentTemplate), 0, "", "", ""},
-                                          New Object() {"EMAILLOG_STATUS", "OUTSTANDING", CInt(EnumEmailLogStatus.Outstanding), 0, "", "", ""},
-                                          New Object() {"EMAILLOGDETAIL_STATUS", "OUTSTANDING", CInt(EnumEmailLogDetailStatus.Outstanding), 0, "", "", ""},
-                                          New Object() {"EMAILLOGDETAIL_STATUS", "READY", CInt(EnumEmailLogDetailStatus.readytosend), 0, "", "", ""},
-                                          New Object() {"EMAILLOGDETAIL_STATUS", "REJECTED", CInt(EnumEmailLogDetailStatus.Rejected), 0, "", "", ""},
-                                          New Object() {"EMAILLOG_RUN_TYPE", "NOTIFICATION", CInt(EnumEmailLogRunType.Notification), 0, "", "", ""},
-                                          New Object() {"EMAILLOGDETAIL_RUN_TYPE", "NOTIFICATION", CInt(EnumEmailLogDetailRunType.Notification), 0, "", "", ""}}
-                Assert.True(.ExecSQL(sParam, New Hashtable From {{"@Param", oRow(0)}, {"@Code", oRow(1)}, {"@NumField1", oRow(2)}, {"@NumField2", oRow(3)}, {"@TextField1", oRow(4)}, {"@TextField2", oRow(5)}, {"@TextField3", oRow(6)}}))
-            Next
             Assert.True(.ExecSQL("INSERT INTO [Debtor] ([DebtorNo], [DebtorName]) VALUES (@No, @Name)", New Hashtable From {{"@No", "D100"}, {"@Name", "Harbour Traders"}}))
             _lDebtorID = .Identity
             For Each sAddress As String In {"accounts@harbour.example", "owner@harbour.example"}
@@ -54,6 +42,10 @@ Public Class MessagingJobTests
     Private Shared Function Scalar(ByVal sSQL As String, Optional ByVal htParameters As Hashtable = Nothing) As Object
         Dim dtsData As DataSet = gtypConnection.dbcConnector.GetDataSet(sSQL, "Table", If(htParameters, New Hashtable))
         Return dtsData.Tables(0).Rows(0)(0)
+    End Function
+
+    Private Shared Function StatusID(ByVal eStatus As EnumEmailLogDetailStatus) As Long
+        Return CLng(Scalar("SELECT [ID] FROM [Param] WHERE [Param] = 'EMAILLOGDETAIL_STATUS' AND [NumField1] = @Value", New Hashtable From {{"@Value", CInt(eStatus)}}))
     End Function
 
     ''' <summary>The letter as the template screen saves it.</summary>
@@ -79,14 +71,14 @@ Public Class MessagingJobTests
         Dim drwLine As DataRow = gtypConnection.dbcConnector.GetDataSet("SELECT * FROM [EmailLogLines]").Tables(0).Rows(0)
         Assert.Equal("Account D100 of Harbour Traders", drwLine("Subject"))
         Assert.Equal("<p>Dear customer</p>", drwLine("Emailbody"))
-        Assert.Equal(CLng(Scalar("SELECT [ID] FROM [Param] WHERE [Param] = 'EMAILLOGDETAIL_STATUS' AND [Code] = 'READY'")), CLng(drwLine("StatusID")))
+        Assert.Equal(StatusID(EnumEmailLogDetailStatus.Ready), CLng(drwLine("StatusID")))
         Assert.Equal({"accounts@harbour.example", "owner@harbour.example"},
                      gtypConnection.dbcConnector.GetDataSet("SELECT [EmailAddress] FROM [EmailLogLineAddress] ORDER BY [ID]").Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString))
     End Sub
 
     <Fact>
-    Public Sub EmailLog_WritesNothingForARunTypeWithoutSetUp_AndRejectsALineItCannotMakeOnce()
-        Assert.False(DBStructure.clsEmailLog.CreateEmailLog(EnumEmailLogRunType.Invoice, _lDebtorID, gtypConnection, EnumEmailLogDetailRunType.Invoice))
+    Public Sub EmailLog_WritesNothingForARunTypeItsListLacks_AndRejectsALineItCannotMakeOnce()
+        Assert.False(DBStructure.clsEmailLog.CreateEmailLog(CType(99, EnumEmailLogRunType), _lDebtorID, gtypConnection, EnumEmailLogDetailRunType.Invoice))
         Assert.Equal(0L, CLng(Scalar("SELECT COUNT(*) FROM [EmailLogHeader]")))
 
         ' An inactive letter cannot be made: its line is rejected, without receivers, and not tried again.
@@ -95,7 +87,7 @@ Public Class MessagingJobTests
         End Using
         Using typEmailLog As New DBStructure.clsEmailLog(gtypConnection)
             Assert.True(typEmailLog.CreateOutstandingEmail())
-            Assert.Equal(CLng(Scalar("SELECT [ID] FROM [Param] WHERE [Param] = 'EMAILLOGDETAIL_STATUS' AND [Code] = 'REJECTED'")), CLng(Scalar("SELECT [StatusID] FROM [EmailLogLines]")))
+            Assert.Equal(StatusID(EnumEmailLogDetailStatus.Rejected), CLng(Scalar("SELECT [StatusID] FROM [EmailLogLines]")))
             Assert.Equal(0L, CLng(Scalar("SELECT COUNT(*) FROM [EmailLogLineAddress]")))
             Assert.False(typEmailLog.CreateOutstandingEmail())
         End Using

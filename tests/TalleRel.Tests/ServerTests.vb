@@ -37,13 +37,10 @@ Public Class ServerTests
         typServerInfo.Databases.Add(New IniFile.cls_Database With {.DatabaseCode = "MAIN", .ServerIPAddress = "127.0.0.1", .ClientIPAddress = "127.0.0.1", .DatabaseName = "LANTAVIA", .UserName = "sa", .Password = "sa"})
         Assert.True(New IniFile.Processor(Mod_Global.gchlHandler).WriteIniFile(typServerInfo))
         Mod_Global.Initialise()
-        ' The e-mail settings, read once and kept: live mode, this machine's SMTP port, the line statuses.
+        ' The e-mail settings, read once and kept: live mode and this machine's SMTP port (the line statuses are in the seed).
         Dim dbcMain As DBConnector.SQLServer = MainDatabase()
         Assert.True(dbcMain.ExecSQL("INSERT INTO [Param] ([Param], [Code], [TextField1]) VALUES ('SYS_PREFERENCES', 'LIVE_MODE', '1') " &
-                                    "INSERT INTO [Param] ([Param], [Code], [Description], [TextField1], [NumField1], [NumField2], [NumField6]) VALUES ('EMAIL_SETUP', 'SMTP', 'server@example.com', '127.0.0.1', 1, " & cSmtpPort & ", 1) " &
-                                    "INSERT INTO [Param] ([Param], [Code], [NumField1]) VALUES ('EMAILLOGDETAIL_STATUS', 'OUTSTANDING', " & CInt(EnumEmailLogDetailStatus.Outstanding) & ") " &
-                                    "INSERT INTO [Param] ([Param], [Code], [NumField1]) VALUES ('EMAILLOGDETAIL_STATUS', 'WAITING', " & CInt(EnumEmailLogDetailStatus.Waiting) & ") " &
-                                    "INSERT INTO [Param] ([Param], [Code], [NumField1]) VALUES ('EMAILLOGDETAIL_STATUS', 'COMPLETED', " & CInt(EnumEmailLogDetailStatus.Completed) & ")"))
+                                    "INSERT INTO [Param] ([Param], [Code], [Description], [TextField1], [NumField1], [NumField2], [NumField6]) VALUES ('EMAIL_SETUP', 'SMTP', 'server@example.com', '127.0.0.1', 1, " & cSmtpPort & ", 1)"))
         dbcMain.CloseDatabase()
         _bPrepared = True
     End Sub
@@ -200,9 +197,9 @@ Public Class ServerTests
         Assert.True(WaitFor(Function() RowCount("SELECT * FROM [ServerQueue]") = 0))
     End Sub
 
-    Private Shared Function StatusID(ByVal sCode As String) As Long
+    Private Shared Function StatusID(ByVal eStatus As EnumEmailLogDetailStatus) As Long
         Dim dbcMain As DBConnector.SQLServer = MainDatabase()
-        Dim lID As Long = CLng(dbcMain.GetDataSet("SELECT [ID] FROM [Param] WHERE [Param] = 'EMAILLOGDETAIL_STATUS' AND [Code] = @Code", "Table", New Hashtable From {{"@Code", sCode}}).Tables(0).Rows(0)(0))
+        Dim lID As Long = CLng(dbcMain.GetDataSet("SELECT [ID] FROM [Param] WHERE [Param] = 'EMAILLOGDETAIL_STATUS' AND [NumField1] = @Value", "Table", New Hashtable From {{"@Value", CInt(eStatus)}}).Tables(0).Rows(0)(0))
         dbcMain.CloseDatabase()
         Return lID
     End Function
@@ -245,9 +242,9 @@ Public Class ServerTests
         Dim dbcMain As DBConnector.SQLServer = MainDatabase()
         Assert.True(dbcMain.ExecSQL("INSERT INTO [EmailLogHeader] ([RunningNo]) VALUES ('T1')"))
         Dim lHeaderID As Long = CLng(dbcMain.GetDataSet("SELECT MAX([ID]) FROM [EmailLogHeader]").Tables(0).Rows(0)(0))
-        Assert.True(dbcMain.ExecSQL("INSERT INTO [EmailLogLines] ([HeaderID], [Subject], [Emailbody], [StatusID], [GroupStatusID]) VALUES (" & lHeaderID & ", 'Invoice 42', 'Please find it attached.', " & StatusID("WAITING") & ", " & StatusID("WAITING") & ")"))
+        Assert.True(dbcMain.ExecSQL("INSERT INTO [EmailLogLines] ([HeaderID], [Subject], [Emailbody], [StatusID], [GroupStatusID]) VALUES (" & lHeaderID & ", 'Invoice 42', 'Please find it attached.', " & StatusID(EnumEmailLogDetailStatus.Waiting) & ", " & StatusID(EnumEmailLogDetailStatus.Waiting) & ")"))
         Dim lLineID As Long = CLng(dbcMain.GetDataSet("SELECT MAX([ID]) FROM [EmailLogLines]").Tables(0).Rows(0)(0))
-        Assert.True(dbcMain.ExecSQL("INSERT INTO [EmailLogLineAddress] ([EmailLogLineID], [EmailAddress], [StatusID]) VALUES (" & lLineID & ", 'customer@example.com', " & StatusID("WAITING") & ")"))
+        Assert.True(dbcMain.ExecSQL("INSERT INTO [EmailLogLineAddress] ([EmailLogLineID], [EmailAddress], [StatusID]) VALUES (" & lLineID & ", 'customer@example.com', " & StatusID(EnumEmailLogDetailStatus.Waiting) & ")"))
         dbcMain.CloseDatabase()
 
         Dim tcpListener As New TcpListener(IPAddress.Loopback, cSmtpPort)
@@ -259,7 +256,7 @@ Public Class ServerTests
             Assert.True(tskMail.Wait(30000))
             Assert.Contains("RCPT TO:<customer@example.com>", tskMail.Result)
             Assert.Contains("Subject: Invoice 42", tskMail.Result)
-            Assert.True(WaitFor(Function() RowCount("SELECT * FROM [EmailLogLines] WHERE [ID] = " & lLineID & " AND [StatusID] = " & StatusID("COMPLETED")) = 1))
+            Assert.True(WaitFor(Function() RowCount("SELECT * FROM [EmailLogLines] WHERE [ID] = " & lLineID & " AND [StatusID] = " & StatusID(EnumEmailLogDetailStatus.Completed)) = 1))
         Finally
             tcpListener.Stop()
         End Try
