@@ -336,6 +336,7 @@ Public Class clsDTFTP
         clFTP.Username = .Username
         clFTP.Password = .Password
         clFTP.Hostname = .IPAddress
+        clFTP.Port = .PortNo
         bUpload = clFTP.Upload(sSourcePathAndName, sTargetPathAndName)
 
         If bUpload Then
@@ -362,6 +363,7 @@ Public Class clsDTFTP
         clFTP.Username = .Username
         clFTP.Password = .Password
         clFTP.Hostname = .IPAddress
+        clFTP.Port = .PortNo
         bDownload = clFTP.Download(sSourcePathAndName, sTargetPathAndName, True)
         If bDownload Then
           DebugWriteline("clsFTP Download " & sSourcePathAndName & " OK")
@@ -389,6 +391,7 @@ Public Class clsDTFTP
         clFTP.Username = .Username
         clFTP.Password = .Password
         clFTP.Hostname = .IPAddress
+        clFTP.Port = .PortNo
         bExists = clFTP.FtpDirectoryExists(sPath)
       End With
     Catch ex As Exception
@@ -407,6 +410,7 @@ Public Class clsDTFTP
         clFTP.Username = .Username
         clFTP.Password = .Password
         clFTP.Hostname = .IPAddress
+        clFTP.Port = .PortNo
         bOk = clFTP.FtpCreateDirectory(sPath)
       End With
     Catch ex As Exception
@@ -424,6 +428,7 @@ Public Class clsDTFTP
         clFTP.Username = .Username
         clFTP.Password = .Password
         clFTP.Hostname = .IPAddress
+        clFTP.Port = .PortNo
         bOk = clFTP.FtpDeleteDirectory(sPath)
       End With
     Catch ex As Exception
@@ -441,6 +446,7 @@ Public Class clsDTFTP
         clFTP.Username = .Username
         clFTP.Password = .Password
         clFTP.Hostname = .IPAddress
+        clFTP.Port = .PortNo
         bOk = clFTP.FtpDirectoryRename(sSourcePath, sTargetPath)
       End With
     Catch ex As Exception
@@ -457,6 +463,7 @@ Public Class clsDTFTP
         clFTP.Username = .Username
         clFTP.Password = .Password
         clFTP.Hostname = .IPAddress
+        clFTP.Port = .PortNo
         bOk = clFTP.FtpFileRename(sSourcePathAndName, sTargetPathAndName)
       End With
     Catch ex As Exception
@@ -474,6 +481,7 @@ Public Class clsDTFTP
         clFTP.Username = .Username
         clFTP.Password = .Password
         clFTP.Hostname = .IPAddress
+        clFTP.Port = .PortNo
         bOk = clFTP.FtpDelete(sPathAndName)
       End With
     Catch ex As Exception
@@ -493,6 +501,7 @@ Public Class clsDTFTP
       With typAction
         clFTP.Username = .Username
         clFTP.Hostname = .IPAddress
+        clFTP.Port = .PortNo
         clFTP.Password = .Password
         FtpFileList = clFTP.ListDirectory(sPath)
       End With

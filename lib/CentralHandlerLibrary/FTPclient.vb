@@ -5,7 +5,8 @@ Namespace FTP
 
     ''' <summary>
     ''' A small FTP client for the data transfer jobs: Hostname (a host name or address, with or
-    ''' without "ftp://"), Username and Password are set first, then each call opens its own
+    ''' without "ftp://"), Port (0: the address's own, else 21), Username and Password are set
+    ''' first, then each call opens its own
     ''' request. Remote paths are taken from the login folder and written with "/". A call returns
     ''' False when the server refuses it; GetFTPResponse then tells why (the server's last answer,
     ''' or the error).
@@ -13,6 +14,7 @@ Namespace FTP
     Public Class FTPclient
 
         Public Property Hostname As String = ""
+        Public Property Port As Integer
         Public Property Username As String = ""
         Public Property Password As String = ""
 
@@ -25,7 +27,7 @@ Namespace FTP
 
         ''' <summary>The server's answer to the last call, or the error that ended it.</summary>
         Public Function GetFTPResponse() As String
-            Return _sLastResponse.Trim
+            Return If(_sLastResponse, "").Trim
         End Function
 
 #Region " Files "
@@ -133,6 +135,7 @@ Namespace FTP
         Private Function CreateRequest(ByVal sRemotePath As String, ByVal sMethod As String) As FtpWebRequest
             Dim sHost As String = If(Hostname, "").Trim.TrimEnd("/"c)
             If Not sHost.StartsWith("ftp://", StringComparison.OrdinalIgnoreCase) Then sHost = "ftp://" & sHost
+            If Port > 0 Then sHost = New UriBuilder(sHost) With {.Port = Port}.Uri.GetLeftPart(UriPartial.Authority)
             Dim ftpRequest As FtpWebRequest = CType(WebRequest.Create(sHost & "/" & If(sRemotePath, "").Replace("\", "/").TrimStart("/"c)), FtpWebRequest)
             ftpRequest.Method = sMethod
             ftpRequest.Credentials = New NetworkCredential(Username, Password)
@@ -187,7 +190,7 @@ Namespace FTP
         Private Function Failed(ByVal ex As Exception) As Boolean
             Dim webError As WebException = TryCast(ex, WebException)
             Dim ftpResponse As FtpWebResponse = If(webError IsNot Nothing, TryCast(webError.Response, FtpWebResponse), Nothing)
-            _sLastResponse = If(ftpResponse IsNot Nothing, ftpResponse.StatusDescription, ex.Message)
+            _sLastResponse = If(ftpResponse IsNot Nothing AndAlso ftpResponse.StatusDescription IsNot Nothing, ftpResponse.StatusDescription, ex.Message)
             Return False
         End Function
 #End Region

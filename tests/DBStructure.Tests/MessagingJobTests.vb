@@ -139,4 +139,60 @@ Public Class MessagingJobTests
         End With
     End Sub
 
+    ''' <summary>
+    ''' A local server started for a test (Debian's python3-pyftpdlib, openssh-server), killed by the
+    ''' test; ready once its port answers.
+    ''' </summary>
+    Private Shared Function StartServer(ByVal sProgram As String, ByVal sArguments As String, ByVal iPort As Integer) As Process
+        Dim prcServer As Process = Process.Start(New ProcessStartInfo(sProgram, sArguments) With {.UseShellExecute = False, .RedirectStandardError = True, .RedirectStandardOutput = True})
+        prcServer.BeginErrorReadLine()
+        prcServer.BeginOutputReadLine()
+        For iTry As Integer = 1 To 50
+            Try
+                Call New Net.Sockets.TcpClient("127.0.0.1", iPort).Close()
+                Return prcServer
+            Catch ex As Net.Sockets.SocketException
+                Threading.Thread.Sleep(200)
+            End Try
+        Next
+        prcServer.Kill()
+        Throw New InvalidOperationException(sProgram & " did not start on port " & iPort)
+    End Function
+
+    Private Shared Function NewFolder(ByVal sName As String) As String
+        Dim sFolder As String = Path.Combine(Path.GetTempPath(), "LANTAVIA " & sName)
+        If Directory.Exists(sFolder) Then Directory.Delete(sFolder, True)
+        Directory.CreateDirectory(sFolder)
+        Return sFolder
+    End Function
+
+    <Fact>
+    Public Sub DataTransferAction_SendsAFileToAnFtpServerOnTheActionsPortAndFetchesItBack()
+        Dim sServerRoot As String = NewFolder("FTP server"), sOutbox As String = NewFolder("FTP outbox"), sInbox As String = NewFolder("FTP inbox")
+        File.WriteAllText(Path.Combine(sOutbox, "manifest 7.csv"), "ManifestNo,Lines" & vbCrLf & "M7,2" & vbCrLf)
+        Dim prcServer As Process = StartServer("/usr/bin/python3", "-m pyftpdlib -i 127.0.0.1 -p 2121 -w -u transfer -P secret -d """ & sServerRoot & """", 2121)
+        Try
+            ' The data transfer job's actions as its screen saves them: up into outbound, then back.
+            Dim typUpload As New LANTAVIA.Entities.cls_DT_Action With {.IPAddress = "127.0.0.1", .PortNo = 2121, .Username = "transfer", .Password = "secret",
+                                                                       .SourceDirectory = sOutbox, .SourceFile = "*.csv", .TargetDirectory = "outbound"}
+            Assert.True(DBStructure.clsDTFTP.Upload(gtypConnection, typUpload))
+            Assert.Equal("ManifestNo,Lines" & vbCrLf & "M7,2" & vbCrLf, File.ReadAllText(Path.Combine(sServerRoot, "outbound", "manifest 7.csv")))
+
+            Dim typDownload As New LANTAVIA.Entities.cls_DT_Action With {.IPAddress = "127.0.0.1", .PortNo = 2121, .Username = "transfer", .Password = "secret",
+                                                                         .SourceDirectory = "outbound", .SourceFile = "*.csv", .TargetDirectory = sInbox}
+            Assert.True(DBStructure.clsDTFTP.Download(gtypConnection, typDownload))
+            Assert.Equal("ManifestNo,Lines" & vbCrLf & "M7,2" & vbCrLf, File.ReadAllText(Path.Combine(sInbox, "manifest 7.csv")))
+
+            ' A refused login fails with the server's answer in the log, a refused connection with why.
+            typDownload.Password = "wrong"
+            Assert.False(DBStructure.clsDTFTP.Download(gtypConnection, typDownload))
+            Assert.Contains("530", DBStructure.clsDTFTP._sLog)
+            typDownload.PortNo = 2122
+            Assert.False(DBStructure.clsDTFTP.Download(gtypConnection, typDownload))
+            Assert.Contains("Unable to connect", DBStructure.clsDTFTP._sLog)
+        Finally
+            prcServer.Kill()
+        End Try
+    End Sub
+
 End Class
