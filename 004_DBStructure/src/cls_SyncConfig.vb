@@ -384,7 +384,6 @@ Public Class cls_SyncConfig
     <Cls_Sync.Field(Sync:=False)>
     Public Property LastPostSyncID() As Long
         Get
-            ' The backing field starts with no value, so this must be assigned before it is read.
             Return _LastPostSyncID.Value
         End Get
         Set(ByVal value As Long)
@@ -396,7 +395,6 @@ Public Class cls_SyncConfig
     <Cls_Sync.Field(Sync:=False)>
     Public Property LastGetSyncID() As Long
         Get
-            ' The backing field starts with no value, so this must be assigned before it is read.
             Return _LastGetSyncID.Value
         End Get
         Set(ByVal value As Long)
@@ -662,10 +660,10 @@ Public Class cls_SyncConfig
     Private _LastPostSyncDateTime As DateTimeOffset
     Private _LastPostSyncGUID As Nullable(Of Guid) = Guid.Empty
     ''' <summary>
-    ''' These two start with no value, unlike the GUID fields above.
+    ''' These two start at 0, as the GUID fields above start empty: a new configuration has synced nothing yet.
     ''' </summary>
-    Private _LastPostSyncID As Nullable(Of Long)
-    Private _LastGetSyncID As Nullable(Of Long)
+    Private _LastPostSyncID As Nullable(Of Long) = 0
+    Private _LastGetSyncID As Nullable(Of Long) = 0
 
     Private _WarehouseId As Long
     Private _WarehouseCode As String

@@ -195,4 +195,18 @@ Public Class MessagingJobTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub SyncConfiguration_NewRowOfTheGridIsSavedWithNothingSyncedYet()
+        ' The sync configurations grid: its table, a row added as the user adds one.
+        Dim tblConfigs As DataTable = gtypConnection.dbcConnector.GetDataSet(DBStructure.clsSyncConfig.GetSQL_SyncConfig(gtypConnection, " WHERE 1 = 0")).Tables(0)
+        Dim sGuid As String = Guid.NewGuid.ToString
+        tblConfigs.Rows.Add(0, "DBStructure.cls_ParamSync", 0, DBNull.Value, DBNull.Value, DBNull.Value, DBNull.Value, 1, sGuid, 100, 50, 0, DBNull.Value, 15, 0)
+
+        Assert.True(DBStructure.clsSyncConfig.UpdateSyncConfigs(tblConfigs, gtypConnection), gchlHandler.GetMessageHistory())
+        Dim drwSaved As DataRow = gtypConnection.dbcConnector.GetDataSet("SELECT * FROM [SyncConfig]").Tables(0).Rows.Cast(Of DataRow).Single
+        Assert.Equal(CLng(drwSaved("ID")), CLng(tblConfigs.Rows(0)("ID")))
+        Assert.Equal({"DBStructure.cls_ParamSync", sGuid, "100", "50", "0", "0"},
+                     {drwSaved("ClassName"), drwSaved("GUID"), drwSaved("ChunkSizeGET"), drwSaved("ChunkSizePOST"), drwSaved("LastPostSyncID"), drwSaved("LastGetSyncID")}.Select(Function(o) o.ToString))
+    End Sub
+
 End Class
