@@ -18,13 +18,11 @@ Public Class clsEventFieldAvailable
 		Dim lstEventFieldAvailable As New List(Of cls_EventFieldAvailable)
 
 		Try
-			' Within this class a True result means the dataset holds rows, as
-			' IsExist_EventFieldAvailable also reads it. A False result returns an empty list
-			' without reporting anything.
+			' An empty dataset (True) returns an empty list without reporting anything.
 			Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
 				Case TrueFalseErrorType.Others
 					typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
-				Case TrueFalseErrorType.True
+				Case TrueFalseErrorType.False
 					For Each dtrDataRow As DataRow In dtsDataset.Tables(0).Rows
 						Dim EventFieldAvailable As New cls_EventFieldAvailable
 						EventFieldAvailable.ID = dtrDataRow.Item("ID")

@@ -209,4 +209,79 @@ Public Class MessagingJobTests
                      {drwSaved("ClassName"), drwSaved("GUID"), drwSaved("ChunkSizeGET"), drwSaved("ChunkSizePOST"), drwSaved("LastPostSyncID"), drwSaved("LastGetSyncID")}.Select(Function(o) o.ToString))
     End Sub
 
+    Private Shared Function Run(ByVal sProgram As String, ByVal sArguments As String) As String
+        Using prcTool As Process = Process.Start(New ProcessStartInfo(sProgram, sArguments) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Dim sOutput As String = prcTool.StandardOutput.ReadToEnd
+            prcTool.WaitForExit()
+            Return sOutput
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub ConsignmentEvent_IsSentAsACsvFileToAnSftpServer()
+        ' An SSH server on this machine (openssh-server) that knows the notification's key; the
+        ' upload's file comes back from its folder.
+        Dim sServer As String = NewFolder("SFTP").Replace(" ", "-")
+        Directory.CreateDirectory(sServer)
+        Directory.CreateDirectory(Path.Combine(sServer, "upload"))
+        Directory.CreateDirectory("/run/sshd")
+        For Each sKey As String In {"host_key", "client_key"}
+            If File.Exists(Path.Combine(sServer, sKey)) Then File.Delete(Path.Combine(sServer, sKey))
+            Run("ssh-keygen", "-q -t ed25519 -N """" -f " & Path.Combine(sServer, sKey))
+        Next
+        File.Copy(Path.Combine(sServer, "client_key.pub"), Path.Combine(sServer, "authorized_keys"), True)
+        File.WriteAllText(Path.Combine(sServer, "sshd_config"), String.Join(vbLf, "Port 2222", "ListenAddress 127.0.0.1", "HostKey " & sServer & "/host_key",
+                                                                         "AuthorizedKeysFile " & sServer & "/authorized_keys", "PidFile " & sServer & "/sshd.pid", "PasswordAuthentication no",
+                                                                         "StrictModes no", "UsePAM no", "Subsystem sftp internal-sftp") & vbLf)
+        Dim sFingerprint As String = Run("ssh-keygen", "-l -E sha256 -f " & sServer & "/host_key.pub").Split(" "c)(1)
+        Dim prcServer As Process = StartServer("/usr/sbin/sshd", "-D -e -f " & sServer & "/sshd_config", 2222)
+        Try
+            With gtypConnection.dbcConnector
+                ' The set-up screens' rows: events on, the event type and its data
+                ' query, delivery by FTP as a flat file, and the debtor's event set-up naming the SFTP
+                ' server, its key and the file, which holds the consignment and the debtor.
+                Dim lYesID As Long = CLng(Scalar("SELECT [ID] FROM [Param] WHERE [Param] = 'YESNO' AND [Code] = 'Yes'"))
+                Assert.True(.ExecSQL("INSERT INTO [ClientPreferences] ([FieldName], [DefaultID]) VALUES ('ENABLE_EVENTS', @Yes)", New Hashtable From {{"@Yes", lYesID}}))
+                Dim sParam As String = "INSERT INTO [Param] ([Param], [Code], [NumField1], [NumField3], [TextField1]) VALUES (@Param, @Code, @NumField1, 0, @TextField1)"
+                Assert.True(.ExecSQL(sParam, New Hashtable From {{"@Param", "EVENTTYPE"}, {"@Code", "CONSIGNMENT_CREATED"}, {"@NumField1", CInt(eEventType.ConsignmentCreated)}, {"@TextField1", "EVENT_CONSIGNMENT"}}))
+                Dim lEventTypeID As Long = .Identity
+                Assert.True(.ExecSQL(sParam, New Hashtable From {{"@Param", "NOTIFICATION_DELIVERYTYPE"}, {"@Code", "FTP"}, {"@NumField1", CInt(eNotificationDeliveryType.FTP)}, {"@TextField1", ""}}))
+                Dim lDeliveryTypeID As Long = .Identity
+                Assert.True(.ExecSQL(sParam, New Hashtable From {{"@Param", "NOTIFICATION_DATATYPE"}, {"@Code", "FLATFILE"}, {"@NumField1", CInt(eNotificationDataType.FlatFile)}, {"@TextField1", ""}}))
+                Dim lDataTypeID As Long = .Identity
+                Assert.True(.ExecSQL("INSERT INTO [SQL_Statements] ([Name], [SQL_Statement]) VALUES ('EVENT_CONSIGNMENT', @SQL)",
+                                     New Hashtable From {{"@SQL", "SELECT [ID] AS [DebtorID], [DebtorNo], %ConsignmentID% AS [ConsignmentID] FROM [Debtor] WHERE [DebtorNo] = 'D100'"}}))
+                Dim sKey As String = File.ReadAllText(Path.Combine(sServer, "client_key"))
+                DBStructure.gEncryption.Encrypt(sKey)
+                DBStructure.gEncryption.Encrypt(sFingerprint)
+                Assert.True(.ExecSQL("INSERT INTO [EventSetup] ([DebtorID], [EventTypeID], [DataTypeID], [DeliveryTypeID], [Url], [UserName], [UseSFTPFlag], [SFTPPrivateKey], [SFTPServerFingerprint], [FileName], [FileExtension], [FileIncludesHeaders], [FieldSeparator]) " &
+                                     "VALUES (@Debtor, @EventType, @DataType, @DeliveryType, @Url, @User, 1, @Key, @Fingerprint, 'CONSIGNMENT_<<CONSIGNMENTID>>', 'csv', 1, ',')",
+                                     New Hashtable From {{"@Debtor", _lDebtorID}, {"@EventType", lEventTypeID}, {"@DataType", lDataTypeID}, {"@DeliveryType", lDeliveryTypeID},
+                                                         {"@Url", "sftp://127.0.0.1:2222" & sServer & "/upload"}, {"@User", Environment.UserName}, {"@Key", sKey}, {"@Fingerprint", sFingerprint}}))
+                Dim lSetupID As Long = .Identity
+                For Each sField As String In {"ConsignmentID", "DebtorNo"}
+                    Assert.True(.ExecSQL("INSERT INTO [EventFieldAvailable] ([EventTypeID], [FieldName]) VALUES (@EventType, @Field)", New Hashtable From {{"@EventType", lEventTypeID}, {"@Field", sField}}))
+                    Assert.True(.ExecSQL("INSERT INTO [EventFieldSetup] ([EventFieldID], [EventSetupID], [EventTypeID], [OrderPosition]) VALUES (@Field, @Setup, @EventType, @Field)",
+                                         New Hashtable From {{"@Field", .Identity}, {"@Setup", lSetupID}, {"@EventType", lEventTypeID}}))
+                Next
+
+                ' The notification run's export of the event by FTP, as clsProcessNotification hands it on
+                ' (the run itself makes no recipient for an FTP delivery, so it exports nothing).
+                Assert.True(DBStructure.clsEvent.CreateConsignmentEvent(eEventType.ConsignmentCreated, 42, 0, 0, Guid.NewGuid, gtypConnection))
+                Dim typEvent As LANTAVIA.Entities.cls_Event = DBStructure.clsEvent.GetEvent(CLng(Scalar("SELECT [ID] FROM [Event]")), gtypConnection)
+                Dim typSetup As LANTAVIA.Entities.cls_EventSetup = DBStructure.clsEventSetup.GetEventSetupList(" WHERE [ID] = " & lSetupID, gtypConnection).Single
+                Dim lstErrors As New List(Of String)
+                Assert.True(DBStructure.clsNotificationExport.ExportNotification_FTP(typSetup, DBStructure.clsEventFieldSetup.GetEventFieldSetupList(" WHERE EventSetupID = " & lSetupID, gtypConnection),
+                                                                                    DBStructure.clsEventFieldAvailable.GetEventFieldAvailableList(" WHERE EventTypeID = " & lEventTypeID, gtypConnection),
+                                                                                    DBStructure.clsEvent.GetNotificationDataForEvent(typEvent, gtypConnection), CType(gtypConnection, DBStructure.clsConnectionVars),
+                                                                                    New LANTAVIA.Entities.cls_Notification With {.EventID = typEvent.ID, .NotificationDataTypeID = lDataTypeID, .NotificationDeliveryTypeID = lDeliveryTypeID},
+                                                                                    lstErrors, EnumEmailAndExportType.Consignment_Created_Alert, True), String.Join(vbLf, lstErrors) & gchlHandler.GetMessageHistory())
+            End With
+            Assert.Equal({"""ConsignmentID"",""DebtorNo""", "42,""D100"""}, File.ReadAllLines(Path.Combine(sServer, "upload", "CONSIGNMENT_42.csv")))
+            Assert.Equal("SFTP Upload succeeded", Scalar("SELECT [Response] FROM [NotificationLog]"))
+        Finally
+            prcServer.Kill()
+        End Try
+    End Sub
+
 End Class
