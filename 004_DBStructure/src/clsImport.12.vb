@@ -335,7 +335,7 @@ Partial Public Class clsImport
                 If typProduct.ID > 0 Then
                     sSQL = clsProduct.GetSQL_Update_Product(typProduct, "", _typConnection)
                 Else
-                    sSQL = clsProduct.GetSQL_Insert_Product(typProduct, "", False, _typConnection, "")
+                    sSQL = clsProduct.GetSQL_Insert_Product(typProduct, "NULL", False, _typConnection, "")
                 End If
                 bReturn = sSQL <> "" AndAlso _typConnection.dbcConnector.ExecTransaction(sSQL)
                 If Not bReturn Then Exit For

@@ -400,7 +400,7 @@ exit_here:
 
                 Dim x As TemplateMap = xa
                 Dim l As List(Of IncomingField) = (From z As IncomingField In _lstInFields
-                                                   Where z.MapMatrix.XLSColumnHeader = x.XLSColumnHeader).ToList
+                                                   Where z.MapMatrix IsNot Nothing AndAlso z.MapMatrix.XLSColumnHeader = x.XLSColumnHeader).ToList
 
 
                 ' Template columns missing from the incoming file still get their working

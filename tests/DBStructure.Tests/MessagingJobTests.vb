@@ -284,4 +284,40 @@ Public Class MessagingJobTests
         End Try
     End Sub
 
+
+    <Fact>
+    Public Sub ImportTemplate_IsSavedAndRunOnATwoLineProductFile()
+        With gtypConnection.dbcConnector
+            ' The import set-up screens' rows (Param lists): the data types, the product code and
+            ' description column types (the code's match, a product ID, kept in the working column
+            ' ProductID), the product data destination, and the template: its name and two fields.
+            Dim sParam As String = "INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [NumField3], [NumField10], [TextField1], [TextField2], [TextField3], [TextField4], [TextField5], [FlagField1], [FlagField2]) " &
+                                   "VALUES (@Param, @Code, @Code, @NumField1, @NumField2, @NumField3, @NumField10, @TextField1, '', @TextField3, '', '', 0, 0)"
+            Dim fnParam As Func(Of String, String, Long, Long, Long, Integer, String, Long) =
+                Function(sList, sCode, lNum1, lNum2, lNum3, iNum10, sText)
+                    Assert.True(.ExecSQL(sParam, New Hashtable From {{"@Param", sList}, {"@Code", sCode}, {"@NumField1", lNum1}, {"@NumField2", lNum2}, {"@NumField3", lNum3}, {"@NumField10", iNum10},
+                                                                      {"@TextField1", If(sList = "IMPORT_TEMPLATE_FIELDS", sText, "")}, {"@TextField3", If(sList = "IMPORT_TEMPLATE_FIELDS", "", sText)}}))
+                    Return .Identity
+                End Function
+            Dim lStringID As Long = fnParam("DATA_TYPE", "STRING", enumDataType.String, 0, 0, 0, "")
+            Dim lNumberID As Long = fnParam("DATA_TYPE", "NUMBER", enumDataType.Number, 0, 0, 0, "")
+            Dim lCodeTypeID As Long = fnParam("IMPORT_TEMPLATE_COLUMN_TYPE", "PRODUCT_CODE", DBStructure.enumImportTemplateColumnType.ProductCode, lNumberID, 0, 0, "ProductID")
+            Dim lDescriptionTypeID As Long = fnParam("IMPORT_TEMPLATE_COLUMN_TYPE", "PRODUCT_SHORT_DESC", DBStructure.enumImportTemplateColumnType.ProductShortDesc, lStringID, 0, 0, "")
+            Dim lDestinationID As Long = fnParam("IMPORT_GENERAL_DESTINATION_TYPE", "PRODUCT", 0, 0, 0, enumImportGenDestinationType.ProductData, "")
+            Dim lTemplateID As Long = fnParam("IMPORT_TEMPLATE_NAMES", "PRODUCTS", lDestinationID, 0, 0, 0, "")
+            fnParam("IMPORT_TEMPLATE_FIELDS", "Product code", lTemplateID, 0, lCodeTypeID, 0, "Product Code")
+            fnParam("IMPORT_TEMPLATE_FIELDS", "Description", lTemplateID, 0, lDescriptionTypeID, 0, "Description")
+
+            Dim sFile As String = Path.Combine(NewFolder("Import"), "products.csv")
+            File.WriteAllText(sFile, "Product Code,Description" & vbCrLf & "P100,Pallet wrap" & vbCrLf & "P200,Carton tape" & vbCrLf)
+            Using typImport As New DBStructure.clsImport(enumImportGenDestinationType.ProductData, gtypConnection)
+                typImport.TemplateID = lTemplateID
+                Assert.True(typImport.LoadInputFile(sFile))
+                Assert.True(typImport.ProcessImportedTable(New LANTAVIAGrid.XtraDBGridView))
+                Assert.True(typImport.SaveImportedTable(True), gchlHandler.GetMessageHistory())
+            End Using
+            Assert.Equal({"P100 Pallet wrap", "P200 Carton tape"}, .GetDataSet("SELECT [Code], [ShortDescription] FROM [Product] ORDER BY [Code]").Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString & " " & r(1).ToString))
+        End With
+    End Sub
+
 End Class
