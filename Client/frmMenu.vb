@@ -17,7 +17,7 @@ Friend Class frmMenu
         {"mnufunctiongroup_listing", "Function Groups"}, {"mnufunctiongroup_entry", "Function Group - Entry"},
         {"mnuwebfunctiongroup_listing", "Web Function Groups"}, {"mnuwebfunctiongroup_entry", "Web Function Group - Entry"},
         {"mnufunction_listing", "Functions"}, {"mnufunction_edit", "Maintain Functions"}, {"mnuwebfunction_edit", "Maintain Web Functions"},
-        {"mnufunctionitem_entry", "Function - Entry"}, {"mnufunctionusers", "Function Users"},
+        {"mnufunctionusers", "Function Users"},
         {"mnuuserpermissions", "User Permissions"}, {"mnuchangeauthorisation", "Change Authorisation"},
         {"mnupricing_listing", "Pricing Listing"}, {"mnupricing_entry", "Pricing - Entry"},
         {"mnupromotionprice", "Promotion Prices"},
@@ -26,8 +26,7 @@ Friend Class frmMenu
         {"mnucustomerrateprinting", "Customer Rate Printing"},
         {"mnuclientpreferences", "Client Preferences"}, {"mnuclientpreferencesuser_edit", "Client Preferences - User"},
         {"mnuclientprefvalues_listing", "Client Preference Values"},
-        {"mnugetvalue", "Get Value"}, {"mnunumberselection", "Number Selection"}, {"mnuquestionbox", "Question Box"},
-        {"mnutextselection", "Text Selection"}, {"mnulogviewer", "System Log"}}
+        {"mnunumberselection", "Number Selection"}, {"mnutextselection", "Text Selection"}, {"mnulogviewer", "System Log"}}
 
     Private ReadOnly lstScreens As New ListBox With {.Dock = DockStyle.Fill, .DisplayMember = "Value", .ValueMember = "Key"}
 
@@ -48,11 +47,15 @@ Friend Class frmMenu
         AddHandler lstScreens.KeyDown, Sub(sender As Object, e As KeyEventArgs) If e.KeyCode = Keys.Enter Then OpenScreen()
     End Sub
 
-    Private Sub OpenScreen()
+    Friend Sub OpenScreen()
         Try
             If lstScreens.SelectedValue Is Nothing Then Exit Sub
             If lstScreens.SelectedValue.ToString = cChangePassword Then
-                gsecSecurity.ChangePassword().ShowDialog(Me)
+                Using frmPassword As Form = gsecSecurity.ChangePassword()
+                    frmPassword.ShowDialog(Me)
+                End Using
+            ElseIf lstScreens.SelectedValue.ToString = "mnucustomerrateprinting" Then
+                DBStructure.clsDynamicPricing.PrintCustomerPriceList(gtypConnection)
             ElseIf lstScreens.SelectedValue.ToString = "mnuclientpreferences" Then
                 OpenClientPreferences()
             Else
@@ -96,8 +99,8 @@ Friend Class frmMenu
 
     ''' <summary>
     ''' A new instance of the screen a menu or listbox name stands for, in the mode its name ends
-    ''' with (_entry/mnuadd, _edit/mnuedit, _view/mnuview, listbox, listing); Nothing for a name
-    ''' whose screen this program does not hold.
+    ''' with (_entry/mnuadd, _edit/mnuedit, _view/mnuview, listbox, listing); for a lookup's browse
+    ''' name whose listing this program does not hold, frmBrowseListing; Nothing for any other name.
     ''' </summary>
     Public Function GetForm(ByVal sName As String) As Form
         Dim frmScreen As Form = Nothing
@@ -163,6 +166,8 @@ Friend Class frmMenu
                 frmScreen = New DBStructure.frmTextSelection(gtypConnection)
             Case "mnulogviewer"
                 frmScreen = New LogSystem.frmLogViewer
+            Case Else
+                If frmBrowseListing.Queries.ContainsKey(sName) Then Return New frmBrowseListing(sName)
         End Select
         If frmScreen Is Nothing Then Return Nothing
 
