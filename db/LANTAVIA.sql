@@ -12788,6 +12788,14 @@ INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MANIF
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES ('AUTO_NUMBER', 'EMAIL_LOG_HEADER', 'E-mail log number', 6, 1, 'EmailLogHeader', 'RunningNo', 'EL')
 GO
 
+-- The recipient created tax invoice (clsCreditorInvoice.PrintInvoiceToPDF, the subcontractor and
+-- driver payments: PrintingFormat FMS_RecipientCreatedInvoice, %InvoiceID% the creditor invoice):
+-- one page a distribution line of the invoice.
+INSERT INTO [PrintingFormat] ([Name], [Report], [SQL_Statement]) VALUES ('FMS_RecipientCreatedInvoice',
+ '<REPORT><TITLE X="0" Y="0" FONT-SIZE="16" BOLD="1">Recipient Created Tax Invoice</TITLE><INVOICE X="0" Y="10">%InvoiceNo% of %InvoiceDate%</INVOICE><CREDITOR X="0" Y="16">%CreditorCode% %CreditorName%</CREDITOR><LINE X1="0" Y1="24" X2="180" Y2="24"/><DESCRIPTION X="0" Y="26" WIDTH="130">%Description%</DESCRIPTION><AMOUNT X="140" Y="26" WIDTH="40" ALIGN="RIGHT">%Amount%</AMOUNT><PRINTED X="0" Y="270" FONT-SIZE="7">Printed %PrintedOn% by %UserName%</PRINTED></REPORT>',
+ '<|START|=Table>SELECT I.[InvoiceNo], I.[InvoiceDate], C.[Code] AS [CreditorCode], C.[Name] AS [CreditorName], D.[Description], D.[Amount] FROM [FMS_CreditorInvoice] AS I INNER JOIN [FMS_CreditorInvoiceDist] AS D ON D.[CreditorInvoiceID] = I.[ID] LEFT JOIN [Creditor] AS C ON C.[ID] = I.[CreditorID] WHERE I.[ID] = %InvoiceID% ORDER BY D.[ID]<|END|>')
+GO
+
 -- Document templates: letters e-mailed to a debtor (clsDocumentTemplate, clsEmail_DocumentTemplate)
 CREATE TABLE [DocumentTemplate] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,

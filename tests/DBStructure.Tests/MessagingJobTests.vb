@@ -320,4 +320,20 @@ Public Class MessagingJobTests
         End With
     End Sub
 
+    <Fact>
+    Public Sub RecipientCreatedInvoice_IsPrintedToAPdfOfAPageAnInvoiceLine()
+        With gtypConnection.dbcConnector
+            Assert.True(.ExecSQL("INSERT INTO [Creditor] ([Code], [Name]) VALUES ('C7', 'Linehaul Partners')"))
+            Assert.True(.ExecSQL("INSERT INTO [FMS_CreditorInvoice] ([CreditorID], [InvoiceNo], [InvoiceDate]) VALUES (@Creditor, 'RCTI-7', '2026-03-31')", New Hashtable From {{"@Creditor", .Identity}}))
+            Dim lInvoiceID As Long = .Identity
+            For Each sLine As String In {"Linehaul March", "Fuel levy"}
+                Assert.True(.ExecSQL("INSERT INTO [FMS_CreditorInvoiceDist] ([CreditorInvoiceID], [Description], [Amount]) VALUES (@Invoice, @Line, 100)", New Hashtable From {{"@Invoice", lInvoiceID}, {"@Line", sLine}}))
+            Next
+            Dim sFile As String = Path.Combine(NewFolder("Print"), "RCTI-7.pdf")
+
+            Assert.True(DBStructure.clsCreditorInvoice.PrintInvoiceToPDF(lInvoiceID, sFile, gtypConnection), gchlHandler.GetMessageHistory())
+            Assert.Equal(2, PdfSharp.Pdf.IO.PdfReader.Open(sFile, PdfSharp.Pdf.IO.PdfDocumentOpenMode.Import).PageCount)
+        End With
+    End Sub
+
 End Class
