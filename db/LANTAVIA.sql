@@ -12788,6 +12788,29 @@ INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MANIF
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES ('AUTO_NUMBER', 'EMAIL_LOG_HEADER', 'E-mail log number', 6, 1, 'EmailLogHeader', 'RunningNo', 'EL')
 GO
 
+-- The report formats and outputs a report item's forms report format names (clsLANTAVIAForms:
+-- LANTAVIA_FORMS_REPORT_FORMAT by enumLANTAVIAFormsReportFormat, LANTAVIA_FORMS_REPORT_DESTINATION by
+-- enumLANTAVIAFormsOutputDestination) and the data source types of a form (MELNEREX_INPUT_DATASOURCE_TYPE
+-- by enumMELNEREXInputDataSourceType), each by its enum value in NumField1 and Code.
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('LANTAVIA_FORMS_REPORT_FORMAT', '1', 'Legacy', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('LANTAVIA_FORMS_REPORT_FORMAT', '10', 'Data wizard', 10)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('LANTAVIA_FORMS_REPORT_FORMAT', '11', 'Form', 11)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('LANTAVIA_FORMS_REPORT_FORMAT', '12', 'Print XML', 12)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('LANTAVIA_FORMS_REPORT_FORMAT', '13', 'Multi presentation client report', 13)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('LANTAVIA_FORMS_REPORT_FORMAT', '14', 'RDLC', 14)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('LANTAVIA_FORMS_REPORT_DESTINATION', '1', 'Preview', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('LANTAVIA_FORMS_REPORT_DESTINATION', '2', 'Printer', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('LANTAVIA_FORMS_REPORT_DESTINATION', '4', 'PDF file', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('LANTAVIA_FORMS_REPORT_DESTINATION', '5', 'HTML file', 5)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('LANTAVIA_FORMS_REPORT_DESTINATION', '8', 'Image file', 8)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MELNEREX_INPUT_DATASOURCE_TYPE', '1', 'SQL view', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MELNEREX_INPUT_DATASOURCE_TYPE', '2', 'SQL stored procedure', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MELNEREX_INPUT_DATASOURCE_TYPE', '3', 'Query builder', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MELNEREX_INPUT_DATASOURCE_TYPE', '10', 'Builder', 10)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MELNEREX_INPUT_DATASOURCE_TYPE', '11', 'Report', 11)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MELNEREX_INPUT_DATASOURCE_TYPE', '12', 'Table', 12)
+GO
+
 -- The recipient created tax invoice (clsCreditorInvoice.PrintInvoiceToPDF, the subcontractor and
 -- driver payments: PrintingFormat FMS_RecipientCreatedInvoice, %InvoiceID% the creditor invoice):
 -- one page a distribution line of the invoice.

@@ -1,6 +1,6 @@
 ' Stand-in for DevExpress on plain Windows Forms: DevExpress.XtraReports (XtraReport, bands, XR controls, parameters,
 ' ReportPrintTool). The report engine is a renderer and is not rebuilt: CreateDocument lays the report's texts (its
-' controls' texts, and the rows of a DataTable/DataView data source) onto one page; the exports write those texts
+' controls' texts, and the rows of a DataTable/DataView or SqlDataSource data source) onto one page; the exports write those texts
 ' (see DevExpress.XtraPrinting.PlainExport); print and preview only raise their events.
 Imports DevExpress.XtraPrinting
 Imports DevExpress.XtraReports.Parameters
@@ -265,6 +265,10 @@ Namespace DevExpress.XtraReports.UI
 
         Private Function DataRows() As List(Of DataRow)
             Dim ds = DataSource
+            If TypeOf ds Is DevExpress.DataAccess.Sql.SqlDataSource Then
+                CType(ds, DevExpress.DataAccess.Sql.SqlDataSource).Fill()
+                ds = CType(ds, DevExpress.DataAccess.Sql.SqlDataSource).Result
+            End If
             If TypeOf ds Is DataSet Then
                 Dim dst = CType(ds, DataSet)
                 ds = If(DataMember <> "" AndAlso dst.Tables.Contains(DataMember), dst.Tables(DataMember), If(dst.Tables.Count > 0, dst.Tables(0), Nothing))
@@ -331,7 +335,32 @@ Namespace DevExpress.XtraReports.UI
             Return DialogResult.OK
         End Function
 
+        ''' <summary>
+        ''' The stand-in's own plain layout, XML: a root element holding a SqlDataSource (Name; its
+        ''' Query elements, each a custom query by Name, the first the report's data member) and the
+        ''' bands (PageHeaderBand, DetailBand) with their XRLabel texts. The data source reaches the
+        ''' database through the program's provider (appSettings DBProvider, as DBConnector's).
+        ''' </summary>
         Public Sub LoadLayout(ByVal stream As IO.Stream)
+            Dim xmlLayout = XDocument.Load(stream).Root
+            For Each xmlItem In xmlLayout.Elements()
+                Select Case xmlItem.Name.LocalName
+                    Case "SqlDataSource"
+                        Dim sqlSource As New DevExpress.DataAccess.Sql.SqlDataSource With {.Name = CStr(xmlItem.Attribute("Name"))}
+                        sqlSource.Connection.ProviderName = If(Configuration.ConfigurationSettings.AppSettings("DBProvider"), sqlSource.Connection.ProviderName)
+                        For Each xmlQuery In xmlItem.Elements("Query")
+                            sqlSource.Queries.Add(New DevExpress.DataAccess.Sql.CustomSqlQuery With {.Name = CStr(xmlQuery.Attribute("Name"))})
+                        Next
+                        DataSource = sqlSource
+                        DataMember = sqlSource.Queries.Select(Function(q) q.Name).FirstOrDefault
+                    Case "PageHeaderBand", "DetailBand"
+                        Dim bndItem As Band = If(xmlItem.Name.LocalName = "DetailBand", New DetailBand, CType(New PageHeaderBand, Band))
+                        For Each xmlLabel In xmlItem.Elements("XRLabel")
+                            bndItem.Controls.Add(New XRLabel With {.Text = CStr(xmlLabel.Attribute("Text"))})
+                        Next
+                        Bands.Add(bndItem)
+                End Select
+            Next
         End Sub
         Public Shared Function FromStream(ByVal stream As IO.Stream, ByVal bLoadState As Boolean) As XtraReport
             Return New XtraReport

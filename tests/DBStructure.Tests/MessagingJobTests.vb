@@ -336,4 +336,35 @@ Public Class MessagingJobTests
         End With
     End Sub
 
+    <Fact>
+    Public Sub RemittanceForm_IsPrintedToAPdfHoldingItsRows()
+        With gtypConnection.dbcConnector
+            ' The data wizard's view, and the form screens' rows: the report item, its form (a table
+            ' data source over the view, in the report stand-in's layout) and its format, to a PDF file.
+            Assert.True(.ExecSQL("CREATE VIEW [_ivRemittanceLines] AS SELECT [ID], [Description], [Amount] FROM [FMS_CreditorInvoiceDist]"))
+            For Each sLine As String In {"Linehaul March", "Fuel levy"}
+                Assert.True(.ExecSQL("INSERT INTO [FMS_CreditorInvoiceDist] ([CreditorInvoiceID], [Description], [Amount]) VALUES (1, @Line, 250)", New Hashtable From {{"@Line", sLine}}))
+            Next
+            Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [NumField1]) VALUES ('LANTAVIA_FORMS_REPORT_ITEM', 'REMITTANCE', @Item)", New Hashtable From {{"@Item", CInt(enumLANTAVIAFormsReportItem.Fin_CreditorPayment_Remittance)}}))
+            Dim lItemID As Long = .Identity
+            Dim sLayout As String = "<XtraReport><SqlDataSource Name=""Remittance""><Query Name=""Lines""/></SqlDataSource><PageHeaderBand><XRLabel Text=""Remittance advice""/></PageHeaderBand><DetailBand><XRLabel Text=""[Description]""/></DetailBand></XtraReport>"
+            Assert.True(.ExecSQL("INSERT INTO [MELNEREX_Form] ([Name], [Code], [ReportLayout], [DataSourceTypeID], [DataSourceName], [ReportItemID]) VALUES ('Remittance', 'REMITTANCE', @Layout, @SourceType, 'RemittanceLines', @Item)",
+                                 New Hashtable From {{"@Layout", Text.Encoding.UTF8.GetBytes(sLayout)}, {"@SourceType", Scalar("SELECT [ID] FROM [Param] WHERE [Param] = 'MELNEREX_INPUT_DATASOURCE_TYPE' AND [NumField1] = 12")}, {"@Item", lItemID}}))
+            Dim lFormID As Long = .Identity
+            Assert.True(.ExecSQL("INSERT INTO [FormsReportFormat] ([ReportItemID], [UseReportFormatID], [MELNEREXFormID], [DefaultOutputTypeID]) VALUES (@Item, @Format, @Form, @Output)",
+                                 New Hashtable From {{"@Item", lItemID}, {"@Format", Scalar("SELECT [ID] FROM [Param] WHERE [Param] = 'LANTAVIA_FORMS_REPORT_FORMAT' AND [NumField1] = 11")}, {"@Form", lFormID},
+                                                     {"@Output", Scalar("SELECT [ID] FROM [Param] WHERE [Param] = 'LANTAVIA_FORMS_REPORT_DESTINATION' AND [NumField1] = 4")}}))
+        End With
+        Dim sFile As String = Path.Combine(NewFolder("Forms"), "Remittance.pdf")
+
+        Using typForms As New DBStructure.clsLANTAVIAForms(gtypConnection, enumLANTAVIAFormsReportItem.Fin_CreditorPayment_Remittance)
+            typForms.ReportFilename = sFile
+            Assert.True(typForms.Print(), gchlHandler.GetMessageHistory())
+        End Using
+        Dim sPdf As String = File.ReadAllText(sFile)
+        Assert.Contains("(Remittance advice)", sPdf)
+        Assert.Contains("Linehaul March", sPdf)
+        Assert.Contains("Fuel levy", sPdf)
+    End Sub
+
 End Class
