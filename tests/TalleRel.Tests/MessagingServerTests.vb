@@ -123,6 +123,8 @@ Public Class MessagingServerTests
                New Hashtable From {{"@Type", lTypeID}, {"@Setup", lSetupID}})
         Insert("INSERT INTO [Param] ([Param], [Code], [Description], [TextField1]) VALUES ('MOBILE_FORMATS', 'AU', '04', '614')")
         Insert("INSERT INTO [ClientPreferences] ([FieldName], [DefaultID]) VALUES ('PROCESS_SMS_REQUESTS', @Yes)", New Hashtable From {{"@Yes", ParamID("YESNO", 1)}})
+        ' Saved as its screens save them: the lists read so far in this process are read again.
+        DBStructure.clsParamVar.Reset(Client.Mod_Start.gtypConnection)
         ' A manifest of two consignments, each receiver with a mobile number.
         Dim lManifestID As Long = Insert("INSERT INTO [TMS_Manifest] ([ManifestNumber]) VALUES ('MSMS1')")
         Dim lstLines As New List(Of Long)
