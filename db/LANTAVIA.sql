@@ -12819,6 +12819,14 @@ INSERT INTO [PrintingFormat] ([Name], [Report], [SQL_Statement]) VALUES ('FMS_Re
  '<|START|=Table>SELECT I.[InvoiceNo], I.[InvoiceDate], C.[Code] AS [CreditorCode], C.[Name] AS [CreditorName], D.[Description], D.[Amount] FROM [FMS_CreditorInvoice] AS I INNER JOIN [FMS_CreditorInvoiceDist] AS D ON D.[CreditorInvoiceID] = I.[ID] LEFT JOIN [Creditor] AS C ON C.[ID] = I.[CreditorID] WHERE I.[ID] = %InvoiceID% ORDER BY D.[ID]<|END|>')
 GO
 
+-- The manual invoice (clsTMSInvoicePrint_Detail: PrintingFormat TMS_ManualInvoice, %invoiceid% the
+-- invoice; %type_enum_creditnotes% and %type_enum_quote% the record types, by their enum value, of a
+-- credit note and a quote): one page an invoice line.
+INSERT INTO [PrintingFormat] ([Name], [Report], [SQL_Statement]) VALUES ('TMS_ManualInvoice',
+ '<REPORT><TITLE X="0" Y="0" FONT-SIZE="16" BOLD="1">%DocumentTitle%</TITLE><INVOICE X="0" Y="10">%InvoiceNo%</INVOICE><CUSTOMER X="0" Y="16">%CustCode% %CustName%</CUSTOMER><LINE X1="0" Y1="24" X2="180" Y2="24"/><NOTES X="0" Y="26" WIDTH="110">%Notes%</NOTES><QTY X="115" Y="26" WIDTH="20" ALIGN="RIGHT">%Qty%</QTY><AMOUNT X="140" Y="26" WIDTH="40" ALIGN="RIGHT">%Amount%</AMOUNT><TOTAL X="140" Y="40" WIDTH="40" ALIGN="RIGHT" BOLD="1">%TotalAmount%</TOTAL><PRINTED X="0" Y="270" FONT-SIZE="7">Printed %PrintedOn% by %UserName%</PRINTED></REPORT>',
+ '<|START|=Table>SELECT CASE (SELECT [NumField1] FROM [Param] WHERE [Param].[ID] = H.[Type_InvCred]) WHEN %type_enum_creditnotes% THEN ''Credit Note'' WHEN %type_enum_quote% THEN ''Quote'' ELSE ''Tax Invoice'' END AS [DocumentTitle], H.[InvoiceNo], H.[CustCode], H.[CustName], H.[TotalAmount], L.[Notes], L.[Qty], L.[Amount] FROM [FMS_InvoiceHeader] AS H INNER JOIN [FMS_InvoiceLines] AS L ON L.[InvoiceHeaderID] = H.[ID] WHERE H.[ID] = %invoiceid% ORDER BY L.[ID]<|END|>')
+GO
+
 -- Document templates: letters e-mailed to a debtor (clsDocumentTemplate, clsEmail_DocumentTemplate)
 CREATE TABLE [DocumentTemplate] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
