@@ -6,8 +6,9 @@
 ' status "queued". Nothing is delivered to a telephone. The SMS set-up's address (SMS_SETUP
 ' TextField2) names it, e.g. 127.0.0.1:5190.
 ' The sender always calls https, so the receiver serves TLS with a certificate for 127.0.0.1 of
-' its own, made once and kept in the user's application data, which it adds to the user's Mono
-' trust store (as `cert-sync --user` does) so that this machine's clients trust it.
+' its own, made once and kept in the user's application data (LANTAVIA/SmsProvider.pfx), which it
+' adds to the user's Mono trust store when that lacks it (as `cert-sync --user` does), so that this
+' machine's clients trust it.
 '   mono SmsProvider.exe [port]    runs it until ENTER, printing each message it takes.
 
 ''' <summary>The HTTPS receiver: Start, then the messages it took are in Messages.</summary>
@@ -136,31 +137,34 @@ Public Class SmsProvider
     End Sub
 
     ''' <summary>
-    ''' The receiver's certificate, made on first use and kept; a new one replaces the old one in
-    ''' the user's trust store.
+    ''' The receiver's certificate, made on first use and kept; the user's trust store is given it
+    ''' when it lacks it (an older one of the stand-in is taken out).
     ''' </summary>
     Private Shared Function GetCertificate() As Security.Cryptography.X509Certificates.X509Certificate2
         Dim sFile As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "LANTAVIA", "SmsProvider.pfx")
-        If File.Exists(sFile) Then Return New Security.Cryptography.X509Certificates.X509Certificate2(sFile, "")
-
-        Dim rsaKey As New Security.Cryptography.RSACryptoServiceProvider(2048)
-        Dim typBuilder As New Mono.Security.X509.X509CertificateBuilder(3) With {
-            .SerialNumber = Guid.NewGuid.ToByteArray, .IssuerName = cSubject, .SubjectName = cSubject, .SubjectPublicKey = rsaKey,
-            .NotBefore = Date.UtcNow.AddDays(-1), .NotAfter = Date.UtcNow.AddYears(10)}
-        typBuilder.Extensions.Add(New Mono.Security.X509.Extensions.SubjectAltNameExtension(Nothing, Nothing, {"127.0.0.1"}, Nothing))
-        Dim crtNew As New Mono.Security.X509.X509Certificate(typBuilder.Sign(rsaKey))
-        Dim p12File As New Mono.Security.X509.PKCS12 With {.Password = ""}
-        p12File.AddCertificate(crtNew)
-        p12File.AddPkcs8ShroudedKeyBag(rsaKey, New Hashtable)
-        Directory.CreateDirectory(Path.GetDirectoryName(sFile))
-        File.WriteAllBytes(sFile, p12File.GetBytes)
+        If Not File.Exists(sFile) Then
+            Dim rsaKey As New Security.Cryptography.RSACryptoServiceProvider(2048)
+            Dim typBuilder As New Mono.Security.X509.X509CertificateBuilder(3) With {
+                .SerialNumber = Guid.NewGuid.ToByteArray, .IssuerName = cSubject, .SubjectName = cSubject, .SubjectPublicKey = rsaKey,
+                .NotBefore = Date.UtcNow.AddDays(-1), .NotAfter = Date.UtcNow.AddYears(10)}
+            typBuilder.Extensions.Add(New Mono.Security.X509.Extensions.SubjectAltNameExtension(Nothing, Nothing, {"127.0.0.1"}, Nothing))
+            Dim p12File As New Mono.Security.X509.PKCS12 With {.Password = ""}
+            p12File.AddCertificate(New Mono.Security.X509.X509Certificate(typBuilder.Sign(rsaKey)))
+            p12File.AddPkcs8ShroudedKeyBag(rsaKey, New Hashtable)
+            Directory.CreateDirectory(Path.GetDirectoryName(sFile))
+            File.WriteAllBytes(sFile, p12File.GetBytes)
+        End If
+        Dim crtServer As New Security.Cryptography.X509Certificates.X509Certificate2(sFile, "")
 
         Dim typTrusted As Mono.Security.X509.X509Store = Mono.Security.X509.X509StoreManager.NewCurrentUser.TrustedRoot
-        For Each crtOld As Mono.Security.X509.X509Certificate In typTrusted.Certificates
-            If crtOld.SubjectName = crtNew.SubjectName Then typTrusted.Remove(crtOld)
-        Next
-        typTrusted.Import(crtNew)
-        Return New Security.Cryptography.X509Certificates.X509Certificate2(sFile, "")
+        Dim crtOwn As New Mono.Security.X509.X509Certificate(crtServer.RawData)
+        If Not typTrusted.Certificates.Cast(Of Mono.Security.X509.X509Certificate).Any(Function(c) c.RawData.SequenceEqual(crtOwn.RawData)) Then
+            For Each crtOld As Mono.Security.X509.X509Certificate In typTrusted.Certificates.Cast(Of Mono.Security.X509.X509Certificate).ToList
+                If crtOld.SubjectName = crtOwn.SubjectName Then typTrusted.Remove(crtOld)
+            Next
+            typTrusted.Import(crtOwn)
+        End If
+        Return crtServer
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
