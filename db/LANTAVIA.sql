@@ -3123,11 +3123,30 @@ INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTO
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_PHYSICAL_STATUS', '19', 'Allocated', 19)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_PHYSICAL_STATUS', '20', 'Partially allocated', 20)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_PHYSICAL_STATUS', '21', 'Import deferred', 21)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_PHYSICAL_STATUS', '22', 'Picking', 22)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_PHYSICAL_STATUS', '23', 'Awaiting picking', 23)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_PHYSICAL_STATUS', '24', 'Awaiting transfer', 24)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_PHYSICAL_STATUS', '26', 'Picked auto complete', 26)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_PHYSICAL_STATUS', '29', 'Completed', 29)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_PHYSICAL_STATUS', '30', 'Started', 30)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_PHYSICAL_STATUS', '33', 'Ready to despatch', 33)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_FINANCIAL_STATUS', '1', 'Entered', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_FINANCIAL_STATUS', '2', 'Priced', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_FINANCIAL_STATUS', '3', 'Ready to invoice', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_FINANCIAL_STATUS', '4', 'Pre-invoice', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_FINANCIAL_STATUS', '5', 'Invoiced', 5)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_FINANCIAL_STATUS', '6', 'Cancelled', 6)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_FINANCIAL_STATUS', '7', 'Processed', 7)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_FINANCIAL_STATUS', '8', 'Non-invoiceable', 8)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_FINANCIAL_STATUS', '9', 'In accounts', 9)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CUSTOMER_ORDER_FINANCIAL_STATUS', '10', 'Posted', 10)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PACKAGE_NUMBER_STATUS', '1', 'Available', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PACKAGE_NUMBER_STATUS', '2', 'Used', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PACKAGE_NUMBER_STATUS', '3', 'Void', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PACKAGE_NUMBER_STATUS', '4', 'Reserved', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PACKAGE_NUMBER_STATUS', '5', 'Deconstructed', 5)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PACKAGE_NUMBER_STATUS', '6', 'Cancelled', 6)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PACKAGE_NUMBER_STATUS', '7', 'Tracked', 7)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('RECORD_LOCK_TYPE', '1', 'Consignment', 1)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('RECORD_LOCK_TYPE', '7', 'Manifest', 7)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('RECORD_LOCK_TYPE', '9', 'Sender receiver', 9)
@@ -13387,4 +13406,545 @@ ELSE
         WHERE [CustomerOrderID] = @CustomerOrderID AND [ProdWHBatchBinID] > 0 GROUP BY [ProdWHBatchBinID]) AS [Lines] ON [Lines].[ProdWHBatchBinID] = [WMS_ProdWHBatchBin].[ID]
     WHERE [WMS_ProdWHBatchBin].[BinLocationID] <> -99
 UPDATE [CustomerOrder] SET [WasPicked] = 1, [PickedByUserID] = @UserID, [LastUpdated] = GETDATE() WHERE [ID] = @CustomerOrderID
+GO
+
+-- ---------------------------------------------------------------- A stock order received on a handheld (the server's queue, clsServerQueue.ProcessReceipt)
+-- A stock order's outstanding stock (each line's SOHQtyOrdered less its SOHQtyReceived) stands on
+-- order in [WMS_ProdWH].[OnOrderQty] of its principal and warehouse while the order waits as the
+-- handheld booked it (STOCK_ORDER_STATUS 4, which the queue sets before ReApplyStockOrderOnOrder).
+-- Quantities in stock units are the line's unit times its [ProdAltUOM].[ConversionQty].
+
+-- The order's stock put on order from its lines as they now stand.
+CREATE PROCEDURE [dbo].[ReApplyStockOrderOnOrder] @StockOrderID bigint
+AS
+UPDATE [WMS_ProdWH] SET [OnOrderQty] = [OnOrderQty] + [Lines].[SOHQuantity]
+FROM [WMS_ProdWH] INNER JOIN (
+    SELECT SUM(CASE WHEN [SOL].[SOHQtyOrdered] > [SOL].[SOHQtyReceived] THEN [SOL].[SOHQtyOrdered] - [SOL].[SOHQtyReceived] ELSE 0 END) AS [SOHQuantity],
+           [SOL].[ProductID], [SO].[PrincipalID], [SO].[WarehouseID]
+    FROM [StockOrderLine] AS [SOL] INNER JOIN [StockOrder] AS [SO] ON [SO].[ID] = [SOL].[StockOrderID]
+    WHERE [SOL].[StockOrderID] = @StockOrderID AND [SOL].[ProductID] > 0
+    GROUP BY [SOL].[ProductID], [SO].[PrincipalID], [SO].[WarehouseID]) AS [Lines]
+ON [Lines].[ProductID] = [WMS_ProdWH].[ProductID] AND [Lines].[PrincipalID] = [WMS_ProdWH].[PrincipalID] AND [Lines].[WarehouseID] = [WMS_ProdWH].[WarehouseID]
+GO
+
+-- Before the order's receipt is saved again from the handheld's lines (its batch lines deleted
+-- next): its stock on order taken off, when it stood on order, and its lines' received
+-- quantities back to none.
+CREATE PROCEDURE [dbo].[RollbackStockOrder] @StockOrderID bigint
+AS
+IF EXISTS (SELECT 1 FROM [StockOrder] INNER JOIN [Param] ON [Param].[ID] = [StockOrder].[StatusID]
+           WHERE [StockOrder].[ID] = @StockOrderID AND [Param].[Param] = 'STOCK_ORDER_STATUS' AND [Param].[NumField1] = 4)
+    UPDATE [WMS_ProdWH] SET [OnOrderQty] = [OnOrderQty] - [Lines].[SOHQuantity]
+    FROM [WMS_ProdWH] INNER JOIN (
+        SELECT SUM(CASE WHEN [SOL].[SOHQtyOrdered] > [SOL].[SOHQtyReceived] THEN [SOL].[SOHQtyOrdered] - [SOL].[SOHQtyReceived] ELSE 0 END) AS [SOHQuantity],
+               [SOL].[ProductID], [SO].[PrincipalID], [SO].[WarehouseID]
+        FROM [StockOrderLine] AS [SOL] INNER JOIN [StockOrder] AS [SO] ON [SO].[ID] = [SOL].[StockOrderID]
+        WHERE [SOL].[StockOrderID] = @StockOrderID AND [SOL].[ProductID] > 0
+        GROUP BY [SOL].[ProductID], [SO].[PrincipalID], [SO].[WarehouseID]) AS [Lines]
+    ON [Lines].[ProductID] = [WMS_ProdWH].[ProductID] AND [Lines].[PrincipalID] = [WMS_ProdWH].[PrincipalID] AND [Lines].[WarehouseID] = [WMS_ProdWH].[WarehouseID]
+UPDATE [StockOrderLine] SET [QtyReceived] = 0, [SOHQtyReceived] = 0 WHERE [StockOrderID] = @StockOrderID
+GO
+
+-- One received batch line of the order, in the arguments' order (clsServerQueue): quantities in
+-- the unit @UOMID ([ProdAltUOM]) and in stock units, its bin, batch, grade, dates and stock note
+-- (the text @StockNotes when no @StockNotesID is given); the order line it belongs to (with no
+-- @StockOrderLineID, the order's line of that product and unit, or a new one ordering
+-- @QtyOrdered) adds it to its received quantities. @IsNew and @PDAStockOrderBatchDetailID are
+-- not used: no caller says what they change.
+CREATE PROCEDURE [dbo].[SaveStockorderBinLine] @StockOrderID bigint, @StockOrderLineID bigint, @ProductID bigint, @SerialBatch nvarchar(255), @QtyReceived decimal(18,6),
+    @UOMID bigint, @GradeID bigint, @UseByDate datetime, @MfgDate datetime, @BinLocationID bigint, @ScannedFlag int, @IsNew int, @QtyOrdered decimal(18,6),
+    @PDAStockOrderBatchDetailID bigint = 0, @StockNotesID bigint = 0, @StockNotes nvarchar(max) = NULL
+AS
+DECLARE @Conversion float
+SET @Conversion = ISNULL((SELECT [ConversionQty] FROM [ProdAltUOM] WHERE [ID] = @UOMID AND [ConversionQty] <> 0), 1)
+IF ISNULL(@StockOrderLineID, 0) = 0
+    SELECT @StockOrderLineID = MIN([ID]) FROM [StockOrderLine] WHERE [StockOrderID] = @StockOrderID AND [ProductID] = @ProductID AND [ProductUOMID] = ISNULL(@UOMID, 0)
+IF ISNULL(@StockOrderLineID, 0) = 0
+BEGIN
+    INSERT INTO [StockOrderLine] ([StockOrderID], [ProductID], [ProductUOMID], [QtyOrdered], [SOHQtyOrdered], [LineNumber])
+    VALUES (@StockOrderID, @ProductID, ISNULL(@UOMID, 0), ISNULL(@QtyOrdered, 0), ISNULL(@QtyOrdered, 0) * @Conversion,
+            CAST((SELECT COUNT(*) + 1 FROM [StockOrderLine] WHERE [StockOrderID] = @StockOrderID) AS nvarchar(20)))
+    SET @StockOrderLineID = SCOPE_IDENTITY()
+END
+IF ISNULL(@StockNotesID, 0) = 0 AND ISNULL(@StockNotes, '') <> ''
+BEGIN
+    SELECT @StockNotesID = MIN([ID]) FROM [WMS_StockNotes] WHERE [Notes] = @StockNotes
+    IF @StockNotesID IS NULL
+    BEGIN
+        INSERT INTO [WMS_StockNotes] ([Notes]) VALUES (@StockNotes)
+        SET @StockNotesID = SCOPE_IDENTITY()
+    END
+END
+INSERT INTO [StockOrderBatchDetail] ([StockOrderID], [StockOrderLineID], [QtyOrdered], [SOHQtyOrdered], [QtyReceived], [SOHQtyReceived], [PDAQtyReceived], [UseByDate], [MfgDate],
+    [SerialBatch], [GradeID], [BinLocationID], [ScannedFlag], [StockNotesID])
+VALUES (@StockOrderID, @StockOrderLineID, ISNULL(@QtyOrdered, 0), ISNULL(@QtyOrdered, 0) * @Conversion, ISNULL(@QtyReceived, 0), ISNULL(@QtyReceived, 0) * @Conversion,
+    ISNULL(@QtyReceived, 0), @UseByDate, @MfgDate, ISNULL(@SerialBatch, ''), ISNULL(@GradeID, 0), ISNULL(@BinLocationID, 0), ISNULL(@ScannedFlag, 0), ISNULL(@StockNotesID, 0))
+UPDATE [StockOrderLine] SET [QtyReceived] = [QtyReceived] + ISNULL(@QtyReceived, 0), [SOHQtyReceived] = [SOHQtyReceived] + ISNULL(@QtyReceived, 0) * @Conversion
+WHERE [ID] = @StockOrderLineID
+GO
+
+-- ---------------------------------------------------------------- Put-away (clsPutAway)
+-- The bins a product can be put away to in a warehouse: the warehouse's active bins of no
+-- principal or of @PrincipalID, with the code and description in @LanguageID, the codes of the
+-- products that have stock in each (LocationProducts, '' for an empty bin), the best ranking of
+-- the product's bin ranges ([WMS_ProdWHBinRange], codes from its first to its last bin) that hold
+-- the bin (bins in none after them) and the bin's access rating. The caller orders them by
+-- RangeRanking, AccessRating and BinLocationCode. @Option (callers always pass 1) is not used: no
+-- caller says what it changes.
+CREATE FUNCTION [dbo].[GetProductPutAwayBins] (@ProductID bigint, @WarehouseID bigint, @PrincipalID bigint, @Option int, @LanguageID bigint)
+RETURNS TABLE
+AS
+RETURN (
+    SELECT [B].[ID] AS [BinLocationID], ISNULL([ML].[Code], [B].[Code]) AS [BinLocationCode], ISNULL([ML].[Description], [B].[Description]) AS [BinLocationDesc],
+        ISNULL((SELECT STRING_AGG([Code], ',') FROM (SELECT DISTINCT [P].[Code] FROM [WMS_ProdWHBatchBin] AS [BB] INNER JOIN [Product] AS [P] ON [P].[ID] = [BB].[ProductID]
+                                                   WHERE [BB].[BinLocationID] = [B].[ID] AND [BB].[SOHQty] <> 0) AS [Located]), '') AS [LocationProducts],
+        ISNULL((SELECT MIN([R].[Ranking]) FROM [WMS_ProdWHBinRange] AS [R] INNER JOIN [WMS_ProdWH] AS [PW] ON [PW].[ID] = [R].[ProductWarehouseID]
+                INNER JOIN [WMS_BinLocation] AS [RF] ON [RF].[ID] = [R].[BinLocationFromID] INNER JOIN [WMS_BinLocation] AS [RT] ON [RT].[ID] = [R].[BinLocationToID]
+                WHERE [PW].[ProductID] = @ProductID AND [PW].[WarehouseID] = @WarehouseID AND [PW].[PrincipalID] = @PrincipalID
+                  AND [B].[Code] >= [RF].[Code] AND [B].[Code] <= [RT].[Code]), 2147483647) AS [RangeRanking],
+        ISNULL([AR].[NumField1], 0) AS [AccessRating], [B].[StorageType]
+    FROM [WMS_BinLocation] AS [B]
+    LEFT JOIN [WMS_BinLocation_ML] AS [ML] ON [ML].[WMS_BinLocationID] = [B].[ID] AND [ML].[LanguageID] = @LanguageID
+    LEFT JOIN [Param] AS [AR] ON [AR].[ID] = [B].[AccessRatingID]
+    WHERE [B].[WarehouseID] = @WarehouseID AND [B].[Active] <> 0 AND ([B].[PrincipalID] = 0 OR [B].[PrincipalID] = @PrincipalID)
+)
+GO
+
+-- The same bins less those already used: bins holding stock, and the bins of @ExcludeBins (IDs
+-- separated by commas), the filters the caller applies itself when the database lacks this one.
+CREATE FUNCTION [dbo].[GetProductPutAwayBins_ExcludeUsed] (@ProductID bigint, @WarehouseID bigint, @PrincipalID bigint, @Option int, @ExcludeBins nvarchar(max), @LanguageID bigint)
+RETURNS TABLE
+AS
+RETURN (
+    SELECT * FROM [dbo].[GetProductPutAwayBins](@ProductID, @WarehouseID, @PrincipalID, @Option, @LanguageID) AS [Bins]
+    WHERE [LocationProducts] = '' AND ',' + ISNULL(@ExcludeBins, '') + ',' NOT LIKE '%,' + CAST([BinLocationID] AS nvarchar(20)) + ',%'
+)
+GO
+
+-- The bins a whole package can be put away to: the warehouse's bins as for a product, ranked by
+-- no product's ranges.
+CREATE FUNCTION [dbo].[GetPackagePutAwayBins] (@PackageID bigint, @WarehouseID bigint, @PrincipalID bigint, @Option int, @LanguageID bigint)
+RETURNS TABLE
+AS
+RETURN (
+    SELECT * FROM [dbo].[GetProductPutAwayBins](0, @WarehouseID, @PrincipalID, @Option, @LanguageID) AS [Bins]
+)
+GO
+
+-- ---------------------------------------------------------------- SMS of a manifest line (clsSendSMS_MessageMedia.PostProcess)
+-- The SMS status of a manifest line (MANIFEST_SMS_STATUS, NumField1 1 and 2 sent, 0 and 3 failed,
+-- for manifest and transport SMS): the line of its manifest that the SMS log's second document names.
+ALTER TABLE [TMS_ManifestLine] ADD [SMSStatusID] bigint NOT NULL DEFAULT 0
+GO
+
+CREATE PROCEDURE [dbo].[UpdateManifestLineSMSStatus] @ManifestID bigint, @ManifestLineID bigint, @SMSStatusID bigint
+AS
+UPDATE [TMS_ManifestLine] SET [SMSStatusID] = @SMSStatusID WHERE [ID] = @ManifestLineID AND [ManifestID] = @ManifestID
+GO
+
+-- ---------------------------------------------------------------- A bulk pick slip picked on a handheld (the server's queue, clsServerQueue.ProcessCustomerOrderBulkPick)
+-- The slip's orders are those of [CustomerOrder].[BulkPickSlipID] not cancelled
+-- (CUSTOMER_ORDER_PHYSICAL_STATUS 8): each is rolled back, picked and committed as one order is.
+-- The handheld's pick lines stand for the product (of one destination, a receiver, when it is
+-- given) across the slip's orders; the staged pick lines name it.
+ALTER TABLE [ServerCustomerOrderBulkPickBatches] ADD [DestinationID] bigint NULL DEFAULT 0
+GO
+
+CREATE PROCEDURE [dbo].[RollbackCustOrderBulkSlip] @BulkPickSlipID bigint
+AS
+DECLARE @CustomerOrderID bigint
+DECLARE SlipOrders CURSOR LOCAL FOR
+    SELECT [ID] FROM [CustomerOrder] WHERE [BulkPickSlipID] = @BulkPickSlipID
+        AND [OperationalStatusID] NOT IN (SELECT [ID] FROM [Param] WHERE [Param] = 'CUSTOMER_ORDER_PHYSICAL_STATUS' AND [NumField1] = 8) ORDER BY [ID]
+OPEN SlipOrders
+FETCH NEXT FROM SlipOrders INTO @CustomerOrderID
+WHILE @@FETCH_STATUS = 0
+BEGIN
+    EXEC [dbo].[RollbackCustOrder] @CustomerOrderID
+    FETCH NEXT FROM SlipOrders INTO @CustomerOrderID
+END
+CLOSE SlipOrders
+DEALLOCATE SlipOrders
+GO
+
+CREATE PROCEDURE [dbo].[PickBulkCustOrder] @BulkPickSlipID bigint, @UserID bigint
+AS
+DECLARE @CustomerOrderID bigint
+DECLARE SlipOrders CURSOR LOCAL FOR
+    SELECT [ID] FROM [CustomerOrder] WHERE [BulkPickSlipID] = @BulkPickSlipID
+        AND [OperationalStatusID] NOT IN (SELECT [ID] FROM [Param] WHERE [Param] = 'CUSTOMER_ORDER_PHYSICAL_STATUS' AND [NumField1] = 8) ORDER BY [ID]
+OPEN SlipOrders
+FETCH NEXT FROM SlipOrders INTO @CustomerOrderID
+WHILE @@FETCH_STATUS = 0
+BEGIN
+    EXEC [dbo].[PickCustOrder] @CustomerOrderID, @UserID
+    FETCH NEXT FROM SlipOrders INTO @CustomerOrderID
+END
+CLOSE SlipOrders
+DEALLOCATE SlipOrders
+GO
+
+CREATE PROCEDURE [dbo].[UpdateBulkCustOrdCommitments] @BulkPickSlipID bigint
+AS
+DECLARE @CustomerOrderID bigint
+DECLARE SlipOrders CURSOR LOCAL FOR
+    SELECT [ID] FROM [CustomerOrder] WHERE [BulkPickSlipID] = @BulkPickSlipID
+        AND [OperationalStatusID] NOT IN (SELECT [ID] FROM [Param] WHERE [Param] = 'CUSTOMER_ORDER_PHYSICAL_STATUS' AND [NumField1] = 8) ORDER BY [ID]
+OPEN SlipOrders
+FETCH NEXT FROM SlipOrders INTO @CustomerOrderID
+WHILE @@FETCH_STATUS = 0
+BEGIN
+    EXEC [dbo].[UpdateCustOrdCommitments] @CustomerOrderID
+    FETCH NEXT FROM SlipOrders INTO @CustomerOrderID
+END
+CLOSE SlipOrders
+DEALLOCATE SlipOrders
+GO
+
+-- One pick line of the slip: @QtyShipped (@QtyPicked) of the batch in @BinLocationID, in the unit
+-- @ProductUOMID, shared over the slip orders' lines of the product (and unit, and destination)
+-- that still want some, in order of the orders and their lines, each up to what it still wants;
+-- each share a pick batch line (no quantity ordered) of its order line, which ships it.
+CREATE PROCEDURE [dbo].[SaveCustOrdBulkPickBatchLine] @BulkPickSlipID bigint, @QtyShipped decimal(18,6), @QtyPicked decimal(18,6), @PickedFlag int, @BinLocationID bigint,
+    @ProductID bigint, @ProductUOMID bigint, @SerialBatch nvarchar(255), @GradeID bigint, @UseByDate datetime, @MfgDate datetime, @PackageID bigint, @DestinationID bigint
+AS
+DECLARE @Conversion float
+DECLARE @BatchBinID bigint
+DECLARE @BatchID bigint
+DECLARE @CustomerOrderID bigint
+DECLARE @CustomerOrderLineID bigint
+DECLARE @Wanted decimal(18,6)
+DECLARE @Shipped decimal(18,6)
+DECLARE @Picked decimal(18,6)
+DECLARE @LineShipped decimal(18,6)
+DECLARE @LinePicked decimal(18,6)
+SET @Conversion = ISNULL((SELECT [ConversionQty] FROM [ProdAltUOM] WHERE [ID] = @ProductUOMID AND [ConversionQty] <> 0), 1)
+SELECT @BatchBinID = MIN([Bin].[ID]) FROM [WMS_ProdWHBatchBin] AS [Bin] INNER JOIN [CustomerOrderBulkSlip] AS [Slip] ON [Slip].[ID] = @BulkPickSlipID
+WHERE [Bin].[WarehouseID] = [Slip].[WarehouseID] AND (ISNULL([Slip].[PrincipalID], 0) = 0 OR [Bin].[PrincipalID] = [Slip].[PrincipalID]) AND [Bin].[ProductID] = @ProductID
+    AND [Bin].[BinLocationID] = @BinLocationID AND [Bin].[Serial_Batch] = ISNULL(@SerialBatch, '') AND [Bin].[GradeID] = ISNULL(@GradeID, 0)
+    AND ([Bin].[UseByDate] = @UseByDate OR ([Bin].[UseByDate] IS NULL AND @UseByDate IS NULL)) AND ([Bin].[MfgDate] = @MfgDate OR ([Bin].[MfgDate] IS NULL AND @MfgDate IS NULL))
+SELECT @BatchID = MIN([Batch].[ID]) FROM [WMS_ProdWHBatch] AS [Batch] INNER JOIN [WMS_ProdWHBatchBin] AS [Bin] ON [Bin].[ID] = @BatchBinID
+WHERE [Batch].[ProductID] = [Bin].[ProductID] AND [Batch].[PrincipalID] = [Bin].[PrincipalID] AND [Batch].[WarehouseID] = [Bin].[WarehouseID]
+    AND [Batch].[Serial_Batch] = [Bin].[Serial_Batch] AND [Batch].[GradeID] = [Bin].[GradeID]
+    AND ([Batch].[UseByDate] = [Bin].[UseByDate] OR ([Batch].[UseByDate] IS NULL AND [Bin].[UseByDate] IS NULL))
+    AND ([Batch].[MfgDate] = [Bin].[MfgDate] OR ([Batch].[MfgDate] IS NULL AND [Bin].[MfgDate] IS NULL))
+SET @Shipped = ISNULL(@QtyShipped, 0)
+SET @Picked = ISNULL(@QtyPicked, 0)
+DECLARE SlipLines CURSOR LOCAL FOR
+    SELECT [COL].[CustomerOrderID], [COL].[ID], [COL].[QtyOrdered] - [COL].[QtyShipped]
+    FROM [CustomerOrderLine] AS [COL] INNER JOIN [CustomerOrder] AS [CO] ON [CO].[ID] = [COL].[CustomerOrderID]
+    WHERE [CO].[BulkPickSlipID] = @BulkPickSlipID AND [COL].[ProductID] = @ProductID AND [COL].[QtyOrdered] > [COL].[QtyShipped]
+        AND (ISNULL(@ProductUOMID, 0) = 0 OR [COL].[ProductUOMID] = @ProductUOMID) AND (ISNULL(@DestinationID, 0) = 0 OR [CO].[DestinationID] = @DestinationID)
+        AND [CO].[OperationalStatusID] NOT IN (SELECT [ID] FROM [Param] WHERE [Param] = 'CUSTOMER_ORDER_PHYSICAL_STATUS' AND [NumField1] = 8)
+    ORDER BY [CO].[ID], [COL].[ID]
+OPEN SlipLines
+FETCH NEXT FROM SlipLines INTO @CustomerOrderID, @CustomerOrderLineID, @Wanted
+WHILE @@FETCH_STATUS = 0 AND (@Shipped > 0 OR @Picked > 0)
+BEGIN
+    SET @LineShipped = CASE WHEN @Shipped < @Wanted THEN @Shipped ELSE @Wanted END
+    SET @LinePicked = CASE WHEN @Picked < @Wanted THEN @Picked ELSE @Wanted END
+    INSERT INTO [CustomerOrderBatchDetail] ([CustomerOrderID], [CustomerOrderLineID], [ProductID], [ProdWHBatchBinID], [SerialBatchID], [SerialBatch], [GradeID], [UseByDate], [MfgDate],
+        [QtyOrdered], [QtyPicked], [QtyShipped], [SOHQtyOrdered], [SOHQtyShipped], [PackageID], [PickedFlag], [PickProdAltUOMID], [PickUOMPickedQty], [PickUOMShippedQty])
+    VALUES (@CustomerOrderID, @CustomerOrderLineID, @ProductID, ISNULL(@BatchBinID, 0), ISNULL(@BatchID, 0), ISNULL(@SerialBatch, ''), ISNULL(@GradeID, 0), @UseByDate, @MfgDate,
+        0, @LinePicked, @LineShipped, 0, @LineShipped * @Conversion, ISNULL(@PackageID, 0), ISNULL(@PickedFlag, 0), ISNULL(@ProductUOMID, 0), @LinePicked, @LineShipped)
+    UPDATE [CustomerOrderLine] SET [QtyShipped] = [QtyShipped] + @LineShipped WHERE [ID] = @CustomerOrderLineID
+    SET @Shipped = @Shipped - @LineShipped
+    SET @Picked = @Picked - @LinePicked
+    FETCH NEXT FROM SlipLines INTO @CustomerOrderID, @CustomerOrderLineID, @Wanted
+END
+CLOSE SlipLines
+DEALLOCATE SlipLines
+GO
+
+-- Stock a handheld picked for the slip from another bin than the one it stood in: @QtyPicked (in
+-- the unit @ProductUOMID) of the batch moved from its row in @StockBinLocationID to its row in
+-- @BinLocationID (made when the bin holds none), with the two movement transactions
+-- (StockTransType.STOCKMOVEMENT, 3) referring to the slip. @DestinationID does not change a move.
+CREATE PROCEDURE [dbo].[PickCustOrderBulkSlipkMoveStock] @BulkPickSlipID bigint, @QtyPicked decimal(18,6), @BinLocationID bigint, @ProductID bigint, @ProductUOMID bigint,
+    @SerialBatch nvarchar(255), @GradeID bigint, @UseByDate datetime, @MfgDate datetime, @DestinationID bigint, @StockBinLocationID bigint, @UserID bigint
+AS
+DECLARE @FromID bigint
+DECLARE @ToID bigint
+DECLARE @SOHQty decimal(18,6)
+SET @SOHQty = ISNULL(@QtyPicked, 0) * ISNULL((SELECT [ConversionQty] FROM [ProdAltUOM] WHERE [ID] = @ProductUOMID AND [ConversionQty] <> 0), 1)
+SELECT @FromID = MIN([Bin].[ID]) FROM [WMS_ProdWHBatchBin] AS [Bin] INNER JOIN [CustomerOrderBulkSlip] AS [Slip] ON [Slip].[ID] = @BulkPickSlipID
+WHERE [Bin].[WarehouseID] = [Slip].[WarehouseID] AND (ISNULL([Slip].[PrincipalID], 0) = 0 OR [Bin].[PrincipalID] = [Slip].[PrincipalID]) AND [Bin].[ProductID] = @ProductID
+    AND [Bin].[BinLocationID] = @StockBinLocationID AND [Bin].[Serial_Batch] = ISNULL(@SerialBatch, '') AND [Bin].[GradeID] = ISNULL(@GradeID, 0)
+    AND ([Bin].[UseByDate] = @UseByDate OR ([Bin].[UseByDate] IS NULL AND @UseByDate IS NULL)) AND ([Bin].[MfgDate] = @MfgDate OR ([Bin].[MfgDate] IS NULL AND @MfgDate IS NULL))
+IF NOT EXISTS (SELECT 1 FROM [WMS_ProdWHBatchBin] AS [Bin] INNER JOIN [WMS_ProdWHBatchBin] AS [Source] ON [Source].[ID] = @FromID
+               WHERE [Bin].[BinLocationID] = @BinLocationID AND [Bin].[PrincipalID] = [Source].[PrincipalID] AND [Bin].[WarehouseID] = [Source].[WarehouseID]
+                 AND [Bin].[ProductID] = [Source].[ProductID] AND [Bin].[Serial_Batch] = [Source].[Serial_Batch] AND [Bin].[GradeID] = [Source].[GradeID] AND [Bin].[StockNotesID] = [Source].[StockNotesID]
+                 AND ([Bin].[UseByDate] = [Source].[UseByDate] OR ([Bin].[UseByDate] IS NULL AND [Source].[UseByDate] IS NULL))
+                 AND ([Bin].[MfgDate] = [Source].[MfgDate] OR ([Bin].[MfgDate] IS NULL AND [Source].[MfgDate] IS NULL)))
+    INSERT INTO [WMS_ProdWHBatchBin] ([PrincipalID], [ProductID], [WarehouseID], [BinLocationID], [GradeID], [Serial_Batch], [UseByDate], [MfgDate], [StockNotesID])
+    SELECT [PrincipalID], [ProductID], [WarehouseID], @BinLocationID, [GradeID], [Serial_Batch], [UseByDate], [MfgDate], [StockNotesID] FROM [WMS_ProdWHBatchBin] WHERE [ID] = @FromID
+SELECT @ToID = MIN([Bin].[ID]) FROM [WMS_ProdWHBatchBin] AS [Bin] INNER JOIN [WMS_ProdWHBatchBin] AS [Source] ON [Source].[ID] = @FromID
+WHERE [Bin].[BinLocationID] = @BinLocationID AND [Bin].[PrincipalID] = [Source].[PrincipalID] AND [Bin].[WarehouseID] = [Source].[WarehouseID]
+    AND [Bin].[ProductID] = [Source].[ProductID] AND [Bin].[Serial_Batch] = [Source].[Serial_Batch] AND [Bin].[GradeID] = [Source].[GradeID] AND [Bin].[StockNotesID] = [Source].[StockNotesID]
+    AND ([Bin].[UseByDate] = [Source].[UseByDate] OR ([Bin].[UseByDate] IS NULL AND [Source].[UseByDate] IS NULL))
+    AND ([Bin].[MfgDate] = [Source].[MfgDate] OR ([Bin].[MfgDate] IS NULL AND [Source].[MfgDate] IS NULL))
+UPDATE [WMS_ProdWHBatchBin] SET [SOHQty] = [SOHQty] - @SOHQty, [LastMovement] = GETDATE() WHERE [ID] = @FromID
+UPDATE [WMS_ProdWHBatchBin] SET [SOHQty] = [SOHQty] + @SOHQty, [LastMovement] = GETDATE() WHERE [ID] = @ToID
+INSERT INTO [WMS_StockTransaction] ([PrincipalID], [ProductID], [WarehouseID], [BinLocationID], [Serial_Batch], [GradeID], [Qty], [TransactionQty], [TransactionDate], [TransactionType],
+    [DocumentDate], [ReferenceID], [Reference], [UserID], [UOMID], [UseByDate], [MfgDate], [StockNotesID])
+SELECT [Bin].[PrincipalID], [Bin].[ProductID], [Bin].[WarehouseID], [Bin].[BinLocationID], [Bin].[Serial_Batch], [Bin].[GradeID],
+    CASE WHEN [Bin].[ID] = @FromID THEN -@SOHQty ELSE @SOHQty END, CASE WHEN [Bin].[ID] = @FromID THEN -@QtyPicked ELSE @QtyPicked END, GETDATE(), 3,
+    GETDATE(), @BulkPickSlipID, [Slip].[SlipNumber], @UserID, ISNULL(@ProductUOMID, 0), [Bin].[UseByDate], [Bin].[MfgDate], [Bin].[StockNotesID]
+FROM [WMS_ProdWHBatchBin] AS [Bin] INNER JOIN [CustomerOrderBulkSlip] AS [Slip] ON [Slip].[ID] = @BulkPickSlipID
+WHERE [Bin].[ID] IN (@FromID, @ToID)
+GO
+
+-- ---------------------------------------------------------------- A purchase order received on a handheld (the server's queue, clsServerQueue.ProcessPurchaseOrder)
+-- A purchase order that a handheld receipt starts: principal, warehouse, supplier, reference, the
+-- user and the delivery docket; entered (PURCHASE_ORDER_STATUS 1), the caller then sets the rest
+-- and reads its ID as the connection's identity.
+CREATE PROCEDURE [dbo].[InsertPurchaseOrder] @PrincipalID bigint, @WarehouseID bigint, @SupplierID bigint, @Reference nvarchar(255), @UserID bigint, @DeliveryDocketNo nvarchar(255)
+AS
+INSERT INTO [PurchaseOrder] ([PrincipalID], [WarehouseID], [SupplierID], [Reference], [EnteredByID], [LastUpdatedByID], [DeliveryDocketNo], [OrderDate], [LastUpdated], [StatusID])
+VALUES (@PrincipalID, @WarehouseID, @SupplierID, ISNULL(@Reference, ''), @UserID, @UserID, ISNULL(@DeliveryDocketNo, ''), GETDATE(), GETDATE(),
+        ISNULL((SELECT [ID] FROM [Param] WHERE [Param] = 'PURCHASE_ORDER_STATUS' AND [NumField1] = 1), 0))
+GO
+
+-- One received bin line of the order, in the arguments' order (clsServerQueue): the order line
+-- of the product and unit @UOMID ([ProdAltUOM]; with no @PurchaseOrderLineID, the order's line of
+-- them, or a new one ordering what came), a batch line of it with the batch, grade, use-by date
+-- and bin. Part received (the handheld's order, PURCHASE_ORDER_STATUS 6), as the queue keeps an
+-- existing line's batches, the quantity is only scanned (PDAQtyReceived); else received, on the
+-- line too. @Option (the queue always passes 0) is not used: no caller says what it stands for.
+CREATE PROCEDURE [dbo].[SavePurchaseOrderBinLine] @PurchaseOrderID bigint, @PurchaseOrderLineID bigint, @ProductID bigint, @SerialBatch nvarchar(255), @QtyReceived decimal(18,6),
+    @UOMID bigint, @GradeID bigint, @UseByDate datetime, @BinLocationID bigint, @Option int, @IsPartReceived int
+AS
+DECLARE @Conversion float
+DECLARE @Received decimal(18,6)
+SET @Conversion = ISNULL((SELECT [ConversionQty] FROM [ProdAltUOM] WHERE [ID] = @UOMID AND [ConversionQty] <> 0), 1)
+SET @Received = CASE WHEN ISNULL(@IsPartReceived, 0) = 1 THEN 0 ELSE ISNULL(@QtyReceived, 0) END
+IF ISNULL(@PurchaseOrderLineID, 0) = 0
+    SELECT @PurchaseOrderLineID = MIN([ID]) FROM [PurchaseOrderLine] WHERE [PurchaseOrderID] = @PurchaseOrderID AND [ProductID] = @ProductID AND [ProductUOMID] = ISNULL(@UOMID, 0)
+IF ISNULL(@PurchaseOrderLineID, 0) = 0
+BEGIN
+    INSERT INTO [PurchaseOrderLine] ([PurchaseOrderID], [ProductID], [ProductUOMID], [QtyOrdered], [SOHQtyOrdered])
+    VALUES (@PurchaseOrderID, @ProductID, ISNULL(@UOMID, 0), ISNULL(@QtyReceived, 0), ISNULL(@QtyReceived, 0) * @Conversion)
+    SET @PurchaseOrderLineID = SCOPE_IDENTITY()
+END
+INSERT INTO [PurchaseOrderBatchDetail] ([PurchaseOrderID], [PurchaseOrderLineID], [ProductID], [QtyOrdered], [SOHQtyOrdered], [QtyReceived], [SOHQtyReceived], [PDAQtyReceived],
+    [SerialBatch], [UseByDate], [GradeID], [BinLocationID])
+VALUES (@PurchaseOrderID, @PurchaseOrderLineID, @ProductID, ISNULL(@QtyReceived, 0), ISNULL(@QtyReceived, 0) * @Conversion, @Received, @Received * @Conversion,
+    CASE WHEN ISNULL(@IsPartReceived, 0) = 1 THEN ISNULL(@QtyReceived, 0) ELSE 0 END, ISNULL(@SerialBatch, ''), @UseByDate, ISNULL(@GradeID, 0), ISNULL(@BinLocationID, 0))
+UPDATE [PurchaseOrderLine] SET [QtyReceived] = [QtyReceived] + @Received, [SOHQtyReceived] = [SOHQtyReceived] + @Received * @Conversion WHERE [ID] = @PurchaseOrderLineID
+GO
+
+-- ---------------------------------------------------------------- A warehouse's quantities put right after a sync (clsSyncConfig's post-processing)
+-- On order in the warehouse ([WMS_ProdWH].[OnOrderQty], FcstOnOrderQty of forecasts) made again
+-- from its open purchase orders as clsPurchaseOrderLine puts them on order (each line's stock
+-- quantity ordered less received; none for a receipted, cancelled or sundry order: PURCHASE_ORDER_STATUS
+-- 2, 3, PURCHASE_ORDER_TYPE 2) and from its stock orders on order (STOCK_ORDER_STATUS 4).
+CREATE PROCEDURE [dbo].[CorrectWHOnOrderQuantities] @WarehouseID bigint
+AS
+UPDATE [WMS_ProdWH] SET
+    [OnOrderQty] = ISNULL((SELECT SUM(CASE WHEN [POL].[SOHQtyOrdered] > [POL].[SOHQtyReceived] THEN [POL].[SOHQtyOrdered] - [POL].[SOHQtyReceived] ELSE 0 END)
+                           FROM [PurchaseOrderLine] AS [POL] INNER JOIN [PurchaseOrder] AS [PO] ON [PO].[ID] = [POL].[PurchaseOrderID]
+                           WHERE [PO].[WarehouseID] = [WMS_ProdWH].[WarehouseID] AND [POL].[ProductID] = [WMS_ProdWH].[ProductID]
+                             AND [PO].[StatusID] NOT IN (SELECT [ID] FROM [Param] WHERE [Param] = 'PURCHASE_ORDER_STATUS' AND [NumField1] IN (2, 3, 5))
+                             AND [PO].[OrderTypeID] NOT IN (SELECT [ID] FROM [Param] WHERE [Param] = 'PURCHASE_ORDER_TYPE' AND [NumField1] = 2)), 0)
+                 + ISNULL((SELECT SUM(CASE WHEN [SOL].[SOHQtyOrdered] > [SOL].[SOHQtyReceived] THEN [SOL].[SOHQtyOrdered] - [SOL].[SOHQtyReceived] ELSE 0 END)
+                           FROM [StockOrderLine] AS [SOL] INNER JOIN [StockOrder] AS [SO] ON [SO].[ID] = [SOL].[StockOrderID]
+                           WHERE [SO].[WarehouseID] = [WMS_ProdWH].[WarehouseID] AND [SO].[PrincipalID] = [WMS_ProdWH].[PrincipalID] AND [SOL].[ProductID] = [WMS_ProdWH].[ProductID]
+                             AND [SO].[StatusID] IN (SELECT [ID] FROM [Param] WHERE [Param] = 'STOCK_ORDER_STATUS' AND [NumField1] = 4)), 0),
+    [FcstOnOrderQty] = ISNULL((SELECT SUM(CASE WHEN [POL].[SOHQtyOrdered] > [POL].[SOHQtyReceived] THEN [POL].[SOHQtyOrdered] - [POL].[SOHQtyReceived] ELSE 0 END)
+                               FROM [PurchaseOrderLine] AS [POL] INNER JOIN [PurchaseOrder] AS [PO] ON [PO].[ID] = [POL].[PurchaseOrderID]
+                               WHERE [PO].[WarehouseID] = [WMS_ProdWH].[WarehouseID] AND [POL].[ProductID] = [WMS_ProdWH].[ProductID]
+                                 AND [PO].[StatusID] IN (SELECT [ID] FROM [Param] WHERE [Param] = 'PURCHASE_ORDER_STATUS' AND [NumField1] = 5)
+                                 AND [PO].[OrderTypeID] NOT IN (SELECT [ID] FROM [Param] WHERE [Param] = 'PURCHASE_ORDER_TYPE' AND [NumField1] = 2)), 0)
+WHERE [WarehouseID] = @WarehouseID
+GO
+
+-- Committed in the warehouse to sales orders ([WMS_ProdWH].[CommittedQty], FcstCommittedQty of
+-- forecasts) made again from its sales order lines as clsSalesOrderLine commits them (each line's
+-- stock quantity ordered less shipped; none for a credit note or an order despatched, delivered,
+-- cancelled, quoted or invoiced: SALES_ORDER_PHYSICAL_STATUS 6, 7, 8, 11, 24; forecasts 9).
+CREATE PROCEDURE [dbo].[CorrectSalesOrderWHCommitments] @WarehouseID bigint
+AS
+UPDATE [WMS_ProdWH] SET
+    [CommittedQty] = ISNULL((SELECT SUM(CASE WHEN [L].[SOHQtyOrdered] > [L].[SOHQtyShipped] THEN [L].[SOHQtyOrdered] - [L].[SOHQtyShipped] ELSE 0 END)
+                             FROM [SalesOrderLine] AS [L] INNER JOIN [SalesOrder] AS [O] ON [O].[ID] = [L].[SalesOrderID]
+                             WHERE [L].[WarehouseID] = [WMS_ProdWH].[WarehouseID] AND [L].[ProductID] = [WMS_ProdWH].[ProductID] AND [O].[IsCreditNote] <> 1
+                               AND [O].[OperationalStatusID] NOT IN (SELECT [ID] FROM [Param] WHERE [Param] = 'SALES_ORDER_PHYSICAL_STATUS' AND [NumField1] IN (6, 7, 8, 9, 11, 24))), 0),
+    [FcstCommittedQty] = ISNULL((SELECT SUM(CASE WHEN [L].[SOHQtyOrdered] > [L].[SOHQtyShipped] THEN [L].[SOHQtyOrdered] - [L].[SOHQtyShipped] ELSE 0 END)
+                                 FROM [SalesOrderLine] AS [L] INNER JOIN [SalesOrder] AS [O] ON [O].[ID] = [L].[SalesOrderID]
+                                 WHERE [L].[WarehouseID] = [WMS_ProdWH].[WarehouseID] AND [L].[ProductID] = [WMS_ProdWH].[ProductID] AND [O].[IsCreditNote] <> 1
+                                   AND [O].[OperationalStatusID] IN (SELECT [ID] FROM [Param] WHERE [Param] = 'SALES_ORDER_PHYSICAL_STATUS' AND [NumField1] = 9)), 0)
+WHERE [WarehouseID] = @WarehouseID
+GO
+
+-- ---------------------------------------------------------------- A sales order bulk pick slip picked on a handheld (the server's queue, clsServerQueue.ProcessSalesOrderBulkSlip)
+-- The slip's orders are those of [SalesOrder].[BulkPickSlipID] not cancelled (SALES_ORDER_PHYSICAL_STATUS 8).
+-- Their lines commit their outstanding stock (ordered less shipped) in [WMS_ProdWH] as
+-- clsSalesOrderLine does (FcstCommittedQty for a forecast, 9; none for a credit note or an order
+-- despatched, delivered, quoted or invoiced: 6, 7, 11, 24). Picked stock is reserved
+-- ([WMS_ProdWHBatchBin].[ReservedQty]) in the order's dispatch bin, or with none in its batch lines' rows.
+
+CREATE PROCEDURE [dbo].[PDA_UpdateBulkSalesOrdCommitments] @BulkPickSlipID bigint
+AS
+UPDATE [WMS_ProdWH] SET
+    [CommittedQty] = [CommittedQty] + ISNULL((SELECT SUM(CASE WHEN [L].[SOHQtyOrdered] > [L].[SOHQtyShipped] THEN [L].[SOHQtyOrdered] - [L].[SOHQtyShipped] ELSE 0 END)
+        FROM [SalesOrderLine] AS [L] INNER JOIN [SalesOrder] AS [O] ON [O].[ID] = [L].[SalesOrderID]
+        WHERE [O].[BulkPickSlipID] = @BulkPickSlipID AND [L].[WarehouseID] = [WMS_ProdWH].[WarehouseID] AND [L].[ProductID] = [WMS_ProdWH].[ProductID] AND [O].[IsCreditNote] <> 1
+          AND [O].[OperationalStatusID] NOT IN (SELECT [ID] FROM [Param] WHERE [Param] = 'SALES_ORDER_PHYSICAL_STATUS' AND [NumField1] IN (6, 7, 8, 9, 11, 24))), 0),
+    [FcstCommittedQty] = [FcstCommittedQty] + ISNULL((SELECT SUM(CASE WHEN [L].[SOHQtyOrdered] > [L].[SOHQtyShipped] THEN [L].[SOHQtyOrdered] - [L].[SOHQtyShipped] ELSE 0 END)
+        FROM [SalesOrderLine] AS [L] INNER JOIN [SalesOrder] AS [O] ON [O].[ID] = [L].[SalesOrderID]
+        WHERE [O].[BulkPickSlipID] = @BulkPickSlipID AND [L].[WarehouseID] = [WMS_ProdWH].[WarehouseID] AND [L].[ProductID] = [WMS_ProdWH].[ProductID] AND [O].[IsCreditNote] <> 1
+          AND [O].[OperationalStatusID] IN (SELECT [ID] FROM [Param] WHERE [Param] = 'SALES_ORDER_PHYSICAL_STATUS' AND [NumField1] = 9)), 0)
+WHERE EXISTS (SELECT 1 FROM [SalesOrderLine] AS [L] INNER JOIN [SalesOrder] AS [O] ON [O].[ID] = [L].[SalesOrderID]
+              WHERE [O].[BulkPickSlipID] = @BulkPickSlipID AND [L].[WarehouseID] = [WMS_ProdWH].[WarehouseID] AND [L].[ProductID] = [WMS_ProdWH].[ProductID])
+GO
+
+-- Before the slip's picks are saved again: its orders' commitments and reservations taken off,
+-- and their lines' stock shipped back to none (the queue sets their quantity shipped to none).
+CREATE PROCEDURE [dbo].[PDA_RollbackSalesOrderBulkSlip] @BulkPickSlipID bigint
+AS
+UPDATE [WMS_ProdWH] SET
+    [CommittedQty] = [CommittedQty] - ISNULL((SELECT SUM(CASE WHEN [L].[SOHQtyOrdered] > [L].[SOHQtyShipped] THEN [L].[SOHQtyOrdered] - [L].[SOHQtyShipped] ELSE 0 END)
+        FROM [SalesOrderLine] AS [L] INNER JOIN [SalesOrder] AS [O] ON [O].[ID] = [L].[SalesOrderID]
+        WHERE [O].[BulkPickSlipID] = @BulkPickSlipID AND [L].[WarehouseID] = [WMS_ProdWH].[WarehouseID] AND [L].[ProductID] = [WMS_ProdWH].[ProductID] AND [O].[IsCreditNote] <> 1
+          AND [O].[OperationalStatusID] NOT IN (SELECT [ID] FROM [Param] WHERE [Param] = 'SALES_ORDER_PHYSICAL_STATUS' AND [NumField1] IN (6, 7, 8, 9, 11, 24))), 0),
+    [FcstCommittedQty] = [FcstCommittedQty] - ISNULL((SELECT SUM(CASE WHEN [L].[SOHQtyOrdered] > [L].[SOHQtyShipped] THEN [L].[SOHQtyOrdered] - [L].[SOHQtyShipped] ELSE 0 END)
+        FROM [SalesOrderLine] AS [L] INNER JOIN [SalesOrder] AS [O] ON [O].[ID] = [L].[SalesOrderID]
+        WHERE [O].[BulkPickSlipID] = @BulkPickSlipID AND [L].[WarehouseID] = [WMS_ProdWH].[WarehouseID] AND [L].[ProductID] = [WMS_ProdWH].[ProductID] AND [O].[IsCreditNote] <> 1
+          AND [O].[OperationalStatusID] IN (SELECT [ID] FROM [Param] WHERE [Param] = 'SALES_ORDER_PHYSICAL_STATUS' AND [NumField1] = 9)), 0)
+WHERE EXISTS (SELECT 1 FROM [SalesOrderLine] AS [L] INNER JOIN [SalesOrder] AS [O] ON [O].[ID] = [L].[SalesOrderID]
+              WHERE [O].[BulkPickSlipID] = @BulkPickSlipID AND [L].[WarehouseID] = [WMS_ProdWH].[WarehouseID] AND [L].[ProductID] = [WMS_ProdWH].[ProductID])
+UPDATE [WMS_ProdWHBatchBin] SET [ReservedQty] = [ReservedQty] - ISNULL((
+    SELECT SUM([D].[SOHQtyShipped]) FROM [SalesOrderBatchDetail] AS [D] INNER JOIN [SalesOrder] AS [O] ON [O].[ID] = [D].[SalesOrderID]
+    INNER JOIN [WMS_ProdWHBatchBin] AS [Bin] ON [Bin].[ID] = [D].[ProdWHBatchBinID]
+    WHERE [O].[BulkPickSlipID] = @BulkPickSlipID
+      AND [O].[OperationalStatusID] NOT IN (SELECT [ID] FROM [Param] WHERE [Param] = 'SALES_ORDER_PHYSICAL_STATUS' AND [NumField1] = 8)
+      AND (([O].[DispatchBinID] = 0 AND [Bin].[ID] = [WMS_ProdWHBatchBin].[ID])
+        OR ([O].[DispatchBinID] > 0 AND [WMS_ProdWHBatchBin].[BinLocationID] = [O].[DispatchBinID] AND [Bin].[PrincipalID] = [WMS_ProdWHBatchBin].[PrincipalID]
+            AND [Bin].[WarehouseID] = [WMS_ProdWHBatchBin].[WarehouseID] AND [Bin].[ProductID] = [WMS_ProdWHBatchBin].[ProductID] AND [Bin].[Serial_Batch] = [WMS_ProdWHBatchBin].[Serial_Batch]
+            AND [Bin].[GradeID] = [WMS_ProdWHBatchBin].[GradeID] AND [Bin].[StockNotesID] = [WMS_ProdWHBatchBin].[StockNotesID]
+            AND ([Bin].[UseByDate] = [WMS_ProdWHBatchBin].[UseByDate] OR ([Bin].[UseByDate] IS NULL AND [WMS_ProdWHBatchBin].[UseByDate] IS NULL))
+            AND ([Bin].[MfgDate] = [WMS_ProdWHBatchBin].[MfgDate] OR ([Bin].[MfgDate] IS NULL AND [WMS_ProdWHBatchBin].[MfgDate] IS NULL))))), 0)
+WHERE [ProductID] IN (SELECT [D].[ProductID] FROM [SalesOrderBatchDetail] AS [D] INNER JOIN [SalesOrder] AS [O] ON [O].[ID] = [D].[SalesOrderID] WHERE [O].[BulkPickSlipID] = @BulkPickSlipID)
+UPDATE [SalesOrderLine] SET [SOHQtyShipped] = 0 WHERE [SalesOrderID] IN (SELECT [ID] FROM [SalesOrder] WHERE [BulkPickSlipID] = @BulkPickSlipID
+    AND [OperationalStatusID] NOT IN (SELECT [ID] FROM [Param] WHERE [Param] = 'SALES_ORDER_PHYSICAL_STATUS' AND [NumField1] = 8))
+GO
+
+-- One pick line of the slip, shared over the slip orders' lines as for a customer order bulk slip
+-- (SaveCustOrdBulkPickBatchLine); the stock row is the slip warehouse's of any principal.
+CREATE PROCEDURE [dbo].[PDA_SaveSalesOrdBulkPickBatchLine] @BulkPickSlipID bigint, @QtyShipped decimal(18,6), @QtyPicked decimal(18,6), @PickedFlag int, @BinLocationID bigint,
+    @ProductID bigint, @ProductUOMID bigint, @SerialBatch nvarchar(255), @GradeID bigint, @UseByDate datetime, @MfgDate datetime, @PackageID bigint
+AS
+DECLARE @Conversion float
+DECLARE @BatchBinID bigint
+DECLARE @BatchID bigint
+DECLARE @SalesOrderID bigint
+DECLARE @SalesOrderLineID bigint
+DECLARE @Wanted decimal(18,6)
+DECLARE @Shipped decimal(18,6)
+DECLARE @Picked decimal(18,6)
+DECLARE @LineShipped decimal(18,6)
+DECLARE @LinePicked decimal(18,6)
+SET @Conversion = ISNULL((SELECT [ConversionQty] FROM [ProdAltUOM] WHERE [ID] = @ProductUOMID AND [ConversionQty] <> 0), 1)
+SELECT @BatchBinID = MIN([Bin].[ID]) FROM [WMS_ProdWHBatchBin] AS [Bin] INNER JOIN [SalesOrderBulkSlip] AS [Slip] ON [Slip].[ID] = @BulkPickSlipID
+WHERE [Bin].[WarehouseID] = [Slip].[WarehouseID] AND [Bin].[ProductID] = @ProductID AND [Bin].[BinLocationID] = @BinLocationID
+    AND [Bin].[Serial_Batch] = ISNULL(@SerialBatch, '') AND [Bin].[GradeID] = ISNULL(@GradeID, 0)
+    AND ([Bin].[UseByDate] = @UseByDate OR ([Bin].[UseByDate] IS NULL AND @UseByDate IS NULL)) AND ([Bin].[MfgDate] = @MfgDate OR ([Bin].[MfgDate] IS NULL AND @MfgDate IS NULL))
+SELECT @BatchID = MIN([Batch].[ID]) FROM [WMS_ProdWHBatch] AS [Batch] INNER JOIN [WMS_ProdWHBatchBin] AS [Bin] ON [Bin].[ID] = @BatchBinID
+WHERE [Batch].[ProductID] = [Bin].[ProductID] AND [Batch].[PrincipalID] = [Bin].[PrincipalID] AND [Batch].[WarehouseID] = [Bin].[WarehouseID]
+    AND [Batch].[Serial_Batch] = [Bin].[Serial_Batch] AND [Batch].[GradeID] = [Bin].[GradeID]
+    AND ([Batch].[UseByDate] = [Bin].[UseByDate] OR ([Batch].[UseByDate] IS NULL AND [Bin].[UseByDate] IS NULL))
+    AND ([Batch].[MfgDate] = [Bin].[MfgDate] OR ([Batch].[MfgDate] IS NULL AND [Bin].[MfgDate] IS NULL))
+SET @Shipped = ISNULL(@QtyShipped, 0)
+SET @Picked = ISNULL(@QtyPicked, 0)
+DECLARE SlipLines CURSOR LOCAL FOR
+    SELECT [L].[SalesOrderID], [L].[ID], [L].[QtyOrdered] - [L].[QtyShipped]
+    FROM [SalesOrderLine] AS [L] INNER JOIN [SalesOrder] AS [O] ON [O].[ID] = [L].[SalesOrderID]
+    WHERE [O].[BulkPickSlipID] = @BulkPickSlipID AND [L].[ProductID] = @ProductID AND [L].[QtyOrdered] > [L].[QtyShipped]
+        AND (ISNULL(@ProductUOMID, 0) = 0 OR [L].[ProductUOMID] = @ProductUOMID)
+        AND [O].[OperationalStatusID] NOT IN (SELECT [ID] FROM [Param] WHERE [Param] = 'SALES_ORDER_PHYSICAL_STATUS' AND [NumField1] = 8)
+    ORDER BY [O].[ID], [L].[ID]
+OPEN SlipLines
+FETCH NEXT FROM SlipLines INTO @SalesOrderID, @SalesOrderLineID, @Wanted
+WHILE @@FETCH_STATUS = 0 AND (@Shipped > 0 OR @Picked > 0)
+BEGIN
+    SET @LineShipped = CASE WHEN @Shipped < @Wanted THEN @Shipped ELSE @Wanted END
+    SET @LinePicked = CASE WHEN @Picked < @Wanted THEN @Picked ELSE @Wanted END
+    INSERT INTO [SalesOrderBatchDetail] ([SalesOrderID], [SalesOrderLineID], [ProductID], [ProdWHBatchBinID], [SerialBatchID], [SerialBatch], [GradeID], [UseByDate], [MfgDate],
+        [QtyOrdered], [QtyPicked], [QtyShipped], [SOHQtyOrdered], [SOHQtyShipped], [PackageID], [PickedFlag])
+    VALUES (@SalesOrderID, @SalesOrderLineID, @ProductID, ISNULL(@BatchBinID, 0), ISNULL(@BatchID, 0), ISNULL(@SerialBatch, ''), ISNULL(@GradeID, 0), @UseByDate, @MfgDate,
+        0, @LinePicked, @LineShipped, 0, @LineShipped * @Conversion, ISNULL(@PackageID, 0), ISNULL(@PickedFlag, 0))
+    UPDATE [SalesOrderLine] SET [QtyShipped] = [QtyShipped] + @LineShipped, [SOHQtyShipped] = [SOHQtyShipped] + @LineShipped * @Conversion WHERE [ID] = @SalesOrderLineID
+    SET @Shipped = @Shipped - @LineShipped
+    SET @Picked = @Picked - @LinePicked
+    FETCH NEXT FROM SlipLines INTO @SalesOrderID, @SalesOrderLineID, @Wanted
+END
+CLOSE SlipLines
+DEALLOCATE SlipLines
+GO
+
+-- The slip picked: each order's picked stock moved from its batch lines' rows into its dispatch
+-- bin (rows made there when missing, with the movement transactions, StockTransType 3) and
+-- reserved there, or with no dispatch bin reserved in its own rows; the orders and the slip
+-- Picked (5), as the queue's other action returns them to Part picked (4) itself.
+CREATE PROCEDURE [dbo].[PDA_PickBulkSalesOrder] @BulkPickSlipID bigint, @UserID bigint
+AS
+DECLARE @SalesOrderID bigint
+DECLARE @DispatchBinID bigint
+DECLARE SlipOrders CURSOR LOCAL FOR
+    SELECT [ID], [DispatchBinID] FROM [SalesOrder] WHERE [BulkPickSlipID] = @BulkPickSlipID
+        AND [OperationalStatusID] NOT IN (SELECT [ID] FROM [Param] WHERE [Param] = 'SALES_ORDER_PHYSICAL_STATUS' AND [NumField1] = 8) ORDER BY [ID]
+OPEN SlipOrders
+FETCH NEXT FROM SlipOrders INTO @SalesOrderID, @DispatchBinID
+WHILE @@FETCH_STATUS = 0
+BEGIN
+    IF @DispatchBinID > 0
+    BEGIN
+        INSERT INTO [WMS_ProdWHBatchBin] ([PrincipalID], [ProductID], [WarehouseID], [BinLocationID], [GradeID], [Serial_Batch], [UseByDate], [MfgDate], [StockNotesID])
+        SELECT DISTINCT [Bin].[PrincipalID], [Bin].[ProductID], [Bin].[WarehouseID], @DispatchBinID, [Bin].[GradeID], [Bin].[Serial_Batch], [Bin].[UseByDate], [Bin].[MfgDate], [Bin].[StockNotesID]
+        FROM [SalesOrderBatchDetail] AS [D] INNER JOIN [WMS_ProdWHBatchBin] AS [Bin] ON [Bin].[ID] = [D].[ProdWHBatchBinID]
+        WHERE [D].[SalesOrderID] = @SalesOrderID AND [D].[SOHQtyShipped] <> 0 AND NOT EXISTS (
+            SELECT 1 FROM [WMS_ProdWHBatchBin] AS [Dsp] WHERE [Dsp].[BinLocationID] = @DispatchBinID AND [Dsp].[PrincipalID] = [Bin].[PrincipalID] AND [Dsp].[WarehouseID] = [Bin].[WarehouseID]
+                AND [Dsp].[ProductID] = [Bin].[ProductID] AND [Dsp].[Serial_Batch] = [Bin].[Serial_Batch] AND [Dsp].[GradeID] = [Bin].[GradeID] AND [Dsp].[StockNotesID] = [Bin].[StockNotesID]
+                AND ([Dsp].[UseByDate] = [Bin].[UseByDate] OR ([Dsp].[UseByDate] IS NULL AND [Bin].[UseByDate] IS NULL))
+                AND ([Dsp].[MfgDate] = [Bin].[MfgDate] OR ([Dsp].[MfgDate] IS NULL AND [Bin].[MfgDate] IS NULL)))
+        INSERT INTO [WMS_StockTransaction] ([PrincipalID], [ProductID], [WarehouseID], [BinLocationID], [Serial_Batch], [GradeID], [Qty], [TransactionQty], [TransactionDate], [TransactionType],
+            [DocumentDate], [ReferenceID], [ReferenceDetailLineID], [Reference], [UserID], [UOMID], [UseByDate], [MfgDate], [StockNotesID], [PackageID])
+        SELECT [Bin].[PrincipalID], [Bin].[ProductID], [Bin].[WarehouseID], [Moves].[BinLocationID], [Bin].[Serial_Batch], [Bin].[GradeID], [Moves].[Sign] * [D].[SOHQtyShipped],
+            [Moves].[Sign] * [D].[QtyShipped], GETDATE(), 3, GETDATE(), @SalesOrderID, [D].[SalesOrderLineID], [O].[OrderNo], @UserID, [L].[ProductUOMID],
+            [Bin].[UseByDate], [Bin].[MfgDate], [Bin].[StockNotesID], [D].[PackageID]
+        FROM [SalesOrderBatchDetail] AS [D] INNER JOIN [WMS_ProdWHBatchBin] AS [Bin] ON [Bin].[ID] = [D].[ProdWHBatchBinID]
+        INNER JOIN [SalesOrder] AS [O] ON [O].[ID] = [D].[SalesOrderID] INNER JOIN [SalesOrderLine] AS [L] ON [L].[ID] = [D].[SalesOrderLineID]
+        INNER JOIN (SELECT -1 AS [Sign], [ID], [BinLocationID] FROM [WMS_ProdWHBatchBin] UNION ALL SELECT 1, [ID], @DispatchBinID FROM [WMS_ProdWHBatchBin]) AS [Moves] ON [Moves].[ID] = [Bin].[ID]
+        WHERE [D].[SalesOrderID] = @SalesOrderID AND [D].[SOHQtyShipped] <> 0 AND [Bin].[BinLocationID] <> @DispatchBinID
+        UPDATE [WMS_ProdWHBatchBin] SET [SOHQty] = [SOHQty] - [Lines].[SOHQuantity], [LastMovement] = GETDATE()
+        FROM [WMS_ProdWHBatchBin] INNER JOIN (
+            SELECT SUM([SOHQtyShipped]) AS [SOHQuantity], [ProdWHBatchBinID] FROM [SalesOrderBatchDetail]
+            WHERE [SalesOrderID] = @SalesOrderID GROUP BY [ProdWHBatchBinID]) AS [Lines] ON [Lines].[ProdWHBatchBinID] = [WMS_ProdWHBatchBin].[ID]
+        WHERE [WMS_ProdWHBatchBin].[BinLocationID] <> @DispatchBinID
+        UPDATE [WMS_ProdWHBatchBin] SET [SOHQty] = [SOHQty] + [Lines].[MovedQuantity], [ReservedQty] = [ReservedQty] + [Lines].[SOHQuantity], [LastMovement] = GETDATE()
+        FROM [WMS_ProdWHBatchBin] INNER JOIN (
+            SELECT SUM([D].[SOHQtyShipped]) AS [SOHQuantity], SUM(CASE WHEN [Bin].[BinLocationID] <> @DispatchBinID THEN [D].[SOHQtyShipped] ELSE 0 END) AS [MovedQuantity],
+                   [Bin].[PrincipalID], [Bin].[WarehouseID], [Bin].[ProductID], [Bin].[Serial_Batch], [Bin].[GradeID], [Bin].[UseByDate], [Bin].[MfgDate], [Bin].[StockNotesID]
+            FROM [SalesOrderBatchDetail] AS [D] INNER JOIN [WMS_ProdWHBatchBin] AS [Bin] ON [Bin].[ID] = [D].[ProdWHBatchBinID]
+            WHERE [D].[SalesOrderID] = @SalesOrderID
+            GROUP BY [Bin].[PrincipalID], [Bin].[WarehouseID], [Bin].[ProductID], [Bin].[Serial_Batch], [Bin].[GradeID], [Bin].[UseByDate], [Bin].[MfgDate], [Bin].[StockNotesID]) AS [Lines]
+        ON [Lines].[PrincipalID] = [WMS_ProdWHBatchBin].[PrincipalID] AND [Lines].[WarehouseID] = [WMS_ProdWHBatchBin].[WarehouseID] AND [Lines].[ProductID] = [WMS_ProdWHBatchBin].[ProductID]
+            AND [Lines].[Serial_Batch] = [WMS_ProdWHBatchBin].[Serial_Batch] AND [Lines].[GradeID] = [WMS_ProdWHBatchBin].[GradeID] AND [Lines].[StockNotesID] = [WMS_ProdWHBatchBin].[StockNotesID]
+            AND ([Lines].[UseByDate] = [WMS_ProdWHBatchBin].[UseByDate] OR ([Lines].[UseByDate] IS NULL AND [WMS_ProdWHBatchBin].[UseByDate] IS NULL))
+            AND ([Lines].[MfgDate] = [WMS_ProdWHBatchBin].[MfgDate] OR ([Lines].[MfgDate] IS NULL AND [WMS_ProdWHBatchBin].[MfgDate] IS NULL))
+        WHERE [WMS_ProdWHBatchBin].[BinLocationID] = @DispatchBinID
+    END
+    ELSE
+        UPDATE [WMS_ProdWHBatchBin] SET [ReservedQty] = [ReservedQty] + [Lines].[SOHQuantity]
+        FROM [WMS_ProdWHBatchBin] INNER JOIN (
+            SELECT SUM([SOHQtyShipped]) AS [SOHQuantity], [ProdWHBatchBinID] FROM [SalesOrderBatchDetail]
+            WHERE [SalesOrderID] = @SalesOrderID AND [ProdWHBatchBinID] > 0 GROUP BY [ProdWHBatchBinID]) AS [Lines] ON [Lines].[ProdWHBatchBinID] = [WMS_ProdWHBatchBin].[ID]
+    FETCH NEXT FROM SlipOrders INTO @SalesOrderID, @DispatchBinID
+END
+CLOSE SlipOrders
+DEALLOCATE SlipOrders
+UPDATE [SalesOrder] SET [OperationalStatusID] = ISNULL((SELECT [ID] FROM [Param] WHERE [Param] = 'SALES_ORDER_PHYSICAL_STATUS' AND [NumField1] = 5), [OperationalStatusID]), [LastUpdated] = GETDATE()
+WHERE [BulkPickSlipID] = @BulkPickSlipID AND [OperationalStatusID] NOT IN (SELECT [ID] FROM [Param] WHERE [Param] = 'SALES_ORDER_PHYSICAL_STATUS' AND [NumField1] = 8)
+UPDATE [SalesOrderBulkSlip] SET [StatusID] = ISNULL((SELECT [ID] FROM [Param] WHERE [Param] = 'SALES_ORDER_PHYSICAL_STATUS' AND [NumField1] = 5), [StatusID]), [LastUpdated] = GETDATE()
+WHERE [ID] = @BulkPickSlipID
 GO
