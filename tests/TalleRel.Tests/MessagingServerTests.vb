@@ -107,7 +107,7 @@ Public Class MessagingServerTests
     End Sub
 
     <Fact>
-    Public Sub TwoSmsOfAManifestAreSentByTheServersSmsTaskToTheProvider()
+    Public Sub TwoSmsOfAManifestAreSentByTheServersSmsTaskToTheProviderAndTheLinesMarked()
         ' The SMS set-up screens' rows: the provider and its set-up (this machine's stand-in), the
         ' manifest document type with its merge query (named by TextField1) and recipients query
         ' (TextField21), the template, and the mobile number format.
@@ -148,6 +148,9 @@ Public Class MessagingServerTests
             Assert.True(ServerTests.WaitFor(Function() Connector.GetDataSet(sLines).Tables(0).Rows.Cast(Of DataRow).Count(Function(r) CLng(r(0)) = ParamID("EMAILLOGDETAIL_STATUS", EnumEmailLogDetailStatus.Send_Successful)) = 2))
             Assert.Equal(typProvider.Messages.Select(Function(m) m.MessageID).OrderBy(Function(s) s),
                          Connector.GetDataSet(sLines).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r(1).ToString).OrderBy(Function(s) s))
+            ' The manifest's lines are marked notified (MANIFEST_SMS_STATUS 1).
+            Assert.True(ServerTests.WaitFor(Function() Connector.GetDataSet("SELECT [SMSStatusID] FROM [TMS_ManifestLine] WHERE [ManifestID] = " & lManifestID).Tables(0).Rows.Cast(Of DataRow).
+                                                      Count(Function(r) CLng(r(0)) = ParamID("MANIFEST_SMS_STATUS", EnumManifestSmsStatus.ManifestNotifySent)) = 2))
         End Using
     End Sub
 
