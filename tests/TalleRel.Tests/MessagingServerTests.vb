@@ -1,4 +1,3 @@
-Imports System.IO
 Imports System.Net
 Imports System.Net.Sockets
 Imports System.Text
@@ -40,38 +39,6 @@ Public Class MessagingServerTests
                                          New Hashtable From {{"@Param", sParam}, {"@Value", iValue}}).Tables(0).Rows(0)(0))
     End Function
 
-    ''' <summary>An SMTP server on this machine that takes iCount messages and returns the conversation.</summary>
-    Private Shared Function ReceiveMail(ByVal tcpListener As TcpListener, ByVal iCount As Integer) As String
-        Dim sbConversation As New StringBuilder
-        For iMessage As Integer = 1 To iCount
-            Using tcpClient As TcpClient = tcpListener.AcceptTcpClient()
-                Dim srdClient As New StreamReader(tcpClient.GetStream(), Encoding.ASCII)
-                Dim swrClient As New StreamWriter(tcpClient.GetStream(), Encoding.ASCII) With {.AutoFlush = True, .NewLine = vbCrLf}
-                swrClient.WriteLine("220 localhost")
-                Do
-                    Dim sLine As String = srdClient.ReadLine()
-                    If sLine Is Nothing Then Exit Do
-                    sbConversation.AppendLine(sLine)
-                    Select Case sLine.Split(" "c)(0).ToUpper
-                        Case "DATA"
-                            swrClient.WriteLine("354 go on")
-                            Do
-                                sLine = srdClient.ReadLine()
-                                sbConversation.AppendLine(sLine)
-                            Loop Until sLine Is Nothing OrElse sLine = "."
-                            swrClient.WriteLine("250 queued")
-                        Case "QUIT"
-                            swrClient.WriteLine("221 bye")
-                            Exit Do
-                        Case Else
-                            swrClient.WriteLine("250 ok")
-                    End Select
-                Loop
-            End Using
-        Next
-        Return sbConversation.ToString
-    End Function
-
     <Fact>
     Public Sub TwoEmailsFromATemplateAreSentByTheMailServerAndTheirHeaderCompleted()
         ' The set-up screens' rows: a letter and two debtors with an address each.
@@ -87,7 +54,7 @@ Public Class MessagingServerTests
         Dim tcpListener As New TcpListener(IPAddress.Loopback, cSmtpPort)
         tcpListener.Start()
         Try
-            Dim tskMail As Task(Of String) = Task.Run(Function() ReceiveMail(tcpListener, 2))
+            Dim tskMail As Task(Of String) = Task.Run(Function() ServerTests.ReceiveOneMail(tcpListener) & ServerTests.ReceiveOneMail(tcpListener))
             Using typDocumentLog As New DBStructure.clsEmailLog.DocumentTemplate(Client.Mod_Start.gtypConnection)
                 For Each lDebtorID As Long In lstDebtors
                     Assert.True(typDocumentLog.EmailDocumentTemplate(lTemplateID, lDebtorID))

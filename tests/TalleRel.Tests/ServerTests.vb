@@ -207,7 +207,7 @@ Public Class ServerTests
     ''' <summary>
     ''' An SMTP server on this machine that takes one message and returns the conversation.
     ''' </summary>
-    Private Shared Function ReceiveOneMail(ByVal tcpListener As TcpListener) As String
+    Friend Shared Function ReceiveOneMail(ByVal tcpListener As TcpListener) As String
         Dim sbConversation As New StringBuilder
         Using tcpClient As TcpClient = tcpListener.AcceptTcpClient()
             Dim stmClient As NetworkStream = tcpClient.GetStream()
