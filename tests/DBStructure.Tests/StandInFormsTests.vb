@@ -273,8 +273,7 @@ Public Class StandInFormsTests
     Public Sub SMSSentForAManifestLine_MarksThatLineSent()
         Dim sParam As String = "INSERT INTO [Param] ([Param], [Code], [NumField1]) VALUES (@Param, @Code, @Value)"
         Dim lManifestType As Long = Insert(sParam, New Hashtable From {{"@Param", "EXPORT_MAILING_TYPE"}, {"@Code", "MANIFEST"}, {"@Value", CInt(EnumEmailAndExportType.Manifest)}})
-        Insert(sParam, New Hashtable From {{"@Param", "MANIFEST_SMS_STATUS"}, {"@Code", "FAILED"}, {"@Value", 0}})
-        Dim lSentID As Long = Insert(sParam, New Hashtable From {{"@Param", "MANIFEST_SMS_STATUS"}, {"@Code", "SENT"}, {"@Value", 1}})
+        Dim lSentID As Long = CLng(gtypConnection.dbcConnector.GetDataSet("SELECT [ID] FROM [Param] WHERE [Param] = 'MANIFEST_SMS_STATUS' AND [NumField1] = 1").Tables(0).Rows(0)(0))
         Dim lManifestID As Long = Insert("INSERT INTO [TMS_Manifest] ([StatusID]) VALUES (0)", Nothing)
         Dim lLineIDs As Long() = {1, 2}.Select(Function(i) Insert("INSERT INTO [TMS_ManifestLine] ([ManifestID]) VALUES (@ManifestID)", New Hashtable From {{"@ManifestID", lManifestID}})).ToArray
         Dim lLogID As Long = Insert("INSERT INTO [SMSLog] ([DocumentTypeID], [DocumentID], [DocumentID_2]) VALUES (@Type, @ManifestID, @LineID)",
