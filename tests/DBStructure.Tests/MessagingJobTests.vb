@@ -241,7 +241,9 @@ Public Class MessagingJobTests
                 ' query, delivery by FTP as a flat file, and the debtor's event set-up naming the SFTP
                 ' server, its key and the file, which holds the consignment and the debtor.
                 Dim lYesID As Long = CLng(Scalar("SELECT [ID] FROM [Param] WHERE [Param] = 'YESNO' AND [Code] = 'Yes'"))
-                Assert.True(.ExecSQL("INSERT INTO [ClientPreferences] ([FieldName], [DefaultID]) VALUES ('ENABLE_EVENTS', @Yes)", New Hashtable From {{"@Yes", lYesID}}))
+                For Each sPreference As String In {"ENABLE_EVENTS", "CREATE_NOTIFICATIONS", "PROCESS_NOTIFICATIONS"}
+                    Assert.True(.ExecSQL("INSERT INTO [ClientPreferences] ([FieldName], [DefaultID]) VALUES (@Name, @Yes)", New Hashtable From {{"@Name", sPreference}, {"@Yes", lYesID}}))
+                Next
                 Dim sParam As String = "INSERT INTO [Param] ([Param], [Code], [NumField1], [NumField3], [TextField1]) VALUES (@Param, @Code, @NumField1, 0, @TextField1)"
                 Assert.True(.ExecSQL(sParam, New Hashtable From {{"@Param", "EVENTTYPE"}, {"@Code", "CONSIGNMENT_CREATED"}, {"@NumField1", CInt(eEventType.ConsignmentCreated)}, {"@TextField1", "EVENT_CONSIGNMENT"}}))
                 Dim lEventTypeID As Long = .Identity
@@ -265,17 +267,10 @@ Public Class MessagingJobTests
                                          New Hashtable From {{"@Field", .Identity}, {"@Setup", lSetupID}, {"@EventType", lEventTypeID}}))
                 Next
 
-                ' The notification run's export of the event by FTP, as clsProcessNotification hands it on
-                ' (the run itself makes no recipient for an FTP delivery, so it exports nothing).
+                ' The event becomes a notification for the FTP set-up, and the notification run exports it.
                 Assert.True(DBStructure.clsEvent.CreateConsignmentEvent(eEventType.ConsignmentCreated, 42, 0, 0, Guid.NewGuid, gtypConnection))
-                Dim typEvent As LANTAVIA.Entities.cls_Event = DBStructure.clsEvent.GetEvent(CLng(Scalar("SELECT [ID] FROM [Event]")), gtypConnection)
-                Dim typSetup As LANTAVIA.Entities.cls_EventSetup = DBStructure.clsEventSetup.GetEventSetupList(" WHERE [ID] = " & lSetupID, gtypConnection).Single
-                Dim lstErrors As New List(Of String)
-                Assert.True(DBStructure.clsNotificationExport.ExportNotification_FTP(typSetup, DBStructure.clsEventFieldSetup.GetEventFieldSetupList(" WHERE EventSetupID = " & lSetupID, gtypConnection),
-                                                                                    DBStructure.clsEventFieldAvailable.GetEventFieldAvailableList(" WHERE EventTypeID = " & lEventTypeID, gtypConnection),
-                                                                                    DBStructure.clsEvent.GetNotificationDataForEvent(typEvent, gtypConnection), CType(gtypConnection, DBStructure.clsConnectionVars),
-                                                                                    New LANTAVIA.Entities.cls_Notification With {.EventID = typEvent.ID, .NotificationDataTypeID = lDataTypeID, .NotificationDeliveryTypeID = lDeliveryTypeID},
-                                                                                    lstErrors, EnumEmailAndExportType.Consignment_Created_Alert, True), String.Join(vbLf, lstErrors) & gchlHandler.GetMessageHistory())
+                Assert.Equal(1, DBStructure.clsCreateNotification.CreateNotifications(gtypConnection).NotificationsCreated)
+                Assert.Equal(1, DBStructure.clsProcessNotification.ProcessNotifications(gtypConnection).NotificationsProcessed)
             End With
             Assert.Equal({"""ConsignmentID"",""DebtorNo""", "42,""D100"""}, File.ReadAllLines(Path.Combine(sServer, "upload", "CONSIGNMENT_42.csv")))
             Assert.Equal("SFTP Upload succeeded", Scalar("SELECT [Response] FROM [NotificationLog]"))
