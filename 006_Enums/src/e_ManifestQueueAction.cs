@@ -24,8 +24,8 @@ public enum e_ManifestQueueAction
     DeconstructTransportPackage = ProcessDeconstructTransportPackage,
     // Members the callers use that the list above did not hold.
     OffloadConsFromManifest = 15, RejectConsFromManifest = 16, ReturnConsForInvestigation = 17,
-    AddConsToManifest = 18, ScannedIntoWarehouse = 19, AcceptConsAfterTransfer = 20,
+    AddConsToManifest = ProcessOntoManfest, ScannedIntoWarehouse = ProcessIntoDepot, AcceptConsAfterTransfer = 20,
     DeliveredToConsignee = 21, ReturnToSender = 22, DeconstructForTransit = 23,
-    AddTransportPackageToManifest = 24, ScanIntoDepotComplete = 25, IntransitToDestination = 26,
+    AddTransportPackageToManifest = ProcessTransportPackageScanning, ScanIntoDepotComplete = 25, IntransitToDestination = MakeInTransit,
     ScanOn = 27, ForceClosure = 28, Removal = 29
 }
