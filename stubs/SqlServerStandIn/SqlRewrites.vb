@@ -430,6 +430,34 @@ Friend Module SqlRewrites
         Return Unmask(sToken, mskSQL).Trim().Trim("["c, "]"c, """"c)
     End Function
 
+    ''' <summary>
+    ''' CROSS / OUTER APPLY (SELECT ..) AS alias: each such subquery stands as a table function of
+    ''' no parameters, its columns the names of its select list, which InlineFunctions puts in place.
+    ''' </summary>
+    Friend Function InlineApplySubqueries(ByVal sText As String, ByVal mskSQL As MaskedSql) As String
+        Dim dicSubqueries As New Dictionary(Of String, Routine)(StringComparer.OrdinalIgnoreCase)
+        Dim rgxApply As New Regex("\b(?:CROSS|OUTER)\s+APPLY\s*(\()\s*SELECT\s+(?:TOP\s*(?:\(\s*\d+\s*\)|\d+)\s+)?", RX_OPT)
+        Dim mtcApply As Match = rgxApply.Match(sText)
+        Do While mtcApply.Success
+            Dim iOpen As Integer = mtcApply.Groups(1).Index
+            Dim iClose As Integer
+            SplitArguments(sText, iOpen + 1, iClose)
+            If iClose < 0 Then Exit Do
+            Dim sSubquery As String = sText.Substring(iOpen + 1, iClose - iOpen - 1)
+            Dim iList As Integer = mtcApply.Index + mtcApply.Length - iOpen - 1
+            Dim iFrom As Integer = FindTopLevel(sSubquery, "FROM", iList)
+            If iFrom < 0 Then Exit Do
+            Dim sName As String = "StandIn_Apply" & dicSubqueries.Count
+            ' An item's name: its alias, or the column it names.
+            Dim lstColumns As List(Of String) = SplitList(sSubquery.Substring(iList, iFrom - iList)).
+                Select(Function(sItem) PlainName(Regex.Match(sItem, "(\x02\d+\x02|\w+)\s*$").Value, mskSQL)).ToList()
+            dicSubqueries(sName) = New Routine With {.Kind = RoutineKind.Table, .Body = Unmask(sSubquery, mskSQL), .Columns = lstColumns}
+            sText = sText.Substring(0, iOpen) & sName & "()" & sText.Substring(iClose + 1)
+            mtcApply = rgxApply.Match(sText)
+        Loop
+        Return InlineFunctions(sText, mskSQL, dicSubqueries, Function(rtnSubquery) rtnSubquery.Columns)
+    End Function
+
 #End Region
 
 #Region "Rewrites of one statement"

@@ -328,6 +328,8 @@ Public Class StandInCommand
 
     ''' <summary>Rewrites and runs one masked statement; its rows are added to the result when bKeep.</summary>
     Private Function RunStatement(ByVal typState As BatchState, ByVal sUnit As String, Optional ByVal bKeep As Boolean = True) As DataTable
+        If RunInsertOutput(typState, sUnit) Then Return Nothing
+        sUnit = SqlRewrites.InlineApplySubqueries(sUnit, typState.Masked)
         ' A table variable names its temporary table; @@FETCH_STATUS is the last FETCH's.
         For Each kvpTable As KeyValuePair(Of String, String) In typState.TableVariables
             sUnit = Regex.Replace(sUnit, Regex.Escape(kvpTable.Key) & "\b", kvpTable.Value, RegexOptions.IgnoreCase)
@@ -364,8 +366,56 @@ Public Class StandInCommand
             If Regex.IsMatch(sUnit, "^CREATE\s+TABLE\b", RegexOptions.IgnoreCase) Then AddBitTriggers(cmdSqlite, sSQL)
         End Using
 
+        If dtResult IsNot Nothing Then KeepBitColumns(dtResult, sUnit, typState.Masked)
         Return dtResult
     End Function
+
+    ''' <summary>
+    ''' INSERT INTO t [(columns)] OUTPUT INSERTED.c, .. INTO @table [(columns)] SELECT/VALUES ..
+    ''' (SQLite has no OUTPUT): the INSERT runs without it, then the rows it added, those past t's
+    ''' last rowid before it, give @table their values. False, and nothing run, for any other statement.
+    ''' </summary>
+    Private Function RunInsertOutput(ByVal typState As BatchState, ByVal sUnit As String) As Boolean
+        Dim mtcOutput As Match = Regex.Match(sUnit, "^(\s*INSERT\s+(?:INTO\s+)?(\x02\d+\x02|\w+)\s*(?:\([^()]*\))?\s*)OUTPUT\s+(.*?)\s+INTO\s+(@\w+)\s*(\([^()]*\))?\s*(?=SELECT\b|VALUES\b|\()",
+                                             RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+        If Not mtcOutput.Success Then Return False
+        Dim sTable As String = mtcOutput.Groups(2).Value
+        typState.Variables("@StandIn_LastRowID") = Evaluate(typState, "IFNULL(MAX(rowid), 0) FROM " & sTable)
+        RunStatement(typState, mtcOutput.Groups(1).Value & sUnit.Substring(mtcOutput.Length))
+        RunStatement(typState, "INSERT INTO " & mtcOutput.Groups(4).Value & " " & mtcOutput.Groups(5).Value & " SELECT " & mtcOutput.Groups(3).Value &
+                               " FROM " & sTable & " AS INSERTED WHERE INSERTED.rowid > @StandIn_LastRowID", False)
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' ISNULL(c, 0) AS name of a bit column c keeps its type in SQL Server (code compares it with
+    ''' True); SQLite gives a number: the result's column name becomes Boolean again.
+    ''' </summary>
+    Private Sub KeepBitColumns(ByVal dtResult As DataTable, ByVal sUnit As String, ByVal mskSQL As SqlRewrites.MaskedSql)
+        For Each mtcIsNull As Match In Regex.Matches(sUnit, "\bISNULL\s*\(\s*(?:(?:\x02\d+\x02|\w+)\s*\.\s*)?(\x02\d+\x02|\w+)\s*,\s*0\s*\)\s*AS\s+(\x02\d+\x02|\w+)", RegexOptions.IgnoreCase)
+            Dim sName As String = SqlRewrites.PlainName(mtcIsNull.Groups(2).Value, mskSQL)
+            If Not dtResult.Columns.Contains(sName) OrElse dtResult.Columns(sName).DataType Is GetType(Boolean) Then Continue For
+            ' A bit column of that name in a table the statement names.
+            Using cmdBit As New SqliteCommand("SELECT COUNT(*) FROM sqlite_master AS [M] JOIN pragma_table_info([M].[name]) AS [C] WHERE [M].[type] = 'table' " &
+                                              "AND [C].[name] = @Column COLLATE NOCASE AND [C].[type] = 'bit' COLLATE NOCASE AND instr(lower(@Statement), lower([M].[name])) > 0", _conConnection.InnerConnection)
+                Dim trnCurrent As StandInTransaction = If(_trnTransaction, _conConnection.CurrentTransaction)
+                If trnCurrent IsNot Nothing AndAlso trnCurrent.InnerTransaction IsNot Nothing Then cmdBit.Transaction = trnCurrent.InnerTransaction
+                cmdBit.Parameters.Add(New SqliteParameter("@Column", SqlRewrites.PlainName(mtcIsNull.Groups(1).Value, mskSQL)))
+                cmdBit.Parameters.Add(New SqliteParameter("@Statement", SqlRewrites.Unmask(sUnit, mskSQL)))
+                If Convert.ToInt64(cmdBit.ExecuteScalar()) = 0 Then Continue For
+            End Using
+            Dim dcNumber As DataColumn = dtResult.Columns(sName)
+            Dim dcBit As DataColumn = dtResult.Columns.Add(sName & "_StandIn", GetType(Boolean))
+            For Each drwRow As DataRow In dtResult.Rows
+                If drwRow(dcNumber) IsNot DBNull.Value Then drwRow(dcBit) = Convert.ToInt64(drwRow(dcNumber)) <> 0
+            Next
+            Dim iOrdinal As Integer = dcNumber.Ordinal
+            dtResult.Columns.Remove(dcNumber)
+            dcBit.ColumnName = sName
+            dcBit.SetOrdinal(iOrdinal)
+            dtResult.AcceptChanges()
+        Next
+    End Sub
 
     ''' <summary>
     ''' SQL Server's bit column stores 1 for any value but 0 and NULL (code writes CInt(True), -1);

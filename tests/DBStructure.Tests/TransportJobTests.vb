@@ -172,28 +172,83 @@ Public Class TransportJobTests
         Assert.True(sMessages = "", sMessages)
     End Sub
 
-    <Fact>
-    Public Sub Manifest_IsCostedForItsCarrier()
-        StartOnNewDatabase("TransportManifestCostTest")
-        Dim lSubcontractorID As Long = SetUpCustomerAndCarrier()
-        Dim typConsignment As cls_TMS_Consignment = BookTwoLines()
+    ''' <summary>
+    ''' The consignment at the Sydney depot, split into its items, which go onto a new manifest of
+    ''' type eType from Sydney to the depot lToDepotID for the carrier lSubcontractorID (0 for none),
+    ''' with a vehicle type and a truck; gives the manifest.
+    ''' </summary>
+    Private Shared Function ManifestOf(ByVal typConsignment As cls_TMS_Consignment, ByVal eType As e_ManifestType, ByVal lToDepotID As Long, ByVal lSubcontractorID As Long) As cls_TMS_Manifest
         Dim typTracking As New clsTrackingParams(gtypConnection)
         Exec("INSERT INTO [TMS_ConsignmentPlanning] ([ConsignmentID], [CNItemLineID], [LocationReferenceTypeID], [LocationReferenceID], [StatusID], [InActualFlag], [LastMovementDate]) VALUES (@ID, 0, @DepotType, 1, @AtDepot, 1, @Date)",
              New Hashtable From {{"@ID", typConsignment.ID}, {"@DepotType", typTracking.DepotLocationID}, {"@Date", Now}, {"@AtDepot", clsParamVar.GetID(gtypConnection, "TRACKING_STATUS", e_TrackingStatus.eAtDepot)}})
         Assert.True(clsConsignmentPlanning.SplitConsignment(typConsignment.ID, False, gtypConnection))
-        Dim typManifest As New cls_TMS_Manifest With {.FromDepotID = 1, ._FromDepotCode = "SYD", .ToDepotID = 2, .DateEntered = Today, .EstStartDateTime = Today, .EstFinishDateTime = Today.AddDays(1), .SubcontractorID = lSubcontractorID,
+        Dim typManifest As New cls_TMS_Manifest With {.FromDepotID = 1, ._FromDepotCode = "SYD", .ToDepotID = lToDepotID, .DateEntered = Today, .EstStartDateTime = Today, .EstFinishDateTime = Today.AddDays(1), .SubcontractorID = lSubcontractorID,
+                                                      .VehicleTypeID = Exec("INSERT INTO [TMS_VehicleType] ([Code], [Description]) VALUES ('RIGID', 'Rigid truck')"),
                                                       .StatusID = clsParamVar.GetID(gtypConnection, "MANIFEST_STATUS", e_ManifestStatus.NEW_MANIFEST)}
         Assert.True(clsTMS_Manifest.InsertTMS_Manifest(typManifest, gtypConnection))
+        Exec("INSERT INTO [TMS_ManifestFleet] ([FleetID], [ManifestID]) SELECT @Fleet, @ID", New Hashtable From {{"@ID", typManifest.ID}, {"@Fleet", Exec("INSERT INTO [Fleet] ([FleetNo], [FleetStatusID]) VALUES ('TRUCK' || @ID, @Available)",
+             New Hashtable From {{"@ID", typManifest.ID}, {"@Available", clsParamVar.GetID(gtypConnection, "VEHICLE_STATUS", eFleetStatus.Available)}})}})
         Dim lstPlanningIDs As List(Of Long) = gtypConnection.dbcConnector.GetDataSet("SELECT [ID] FROM [TMS_ConsignmentPlanning] WHERE [ConsignmentID] = @ID AND [InActualFlag] = 1 AND [CNItemLineID] > 0", "Table",
                                                                                      New Hashtable From {{"@ID", typConsignment.ID}}).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) CLng(r("ID"))).ToList
-        Assert.True(clsTMS_Manifest.SetConsignmentToManifest(1, lstPlanningIDs, typManifest.ID, 0, e_ManifestType.Line_Haul, typTracking, gtypConnection))
+        Assert.True(clsTMS_Manifest.SetConsignmentToManifest(1, lstPlanningIDs, typManifest.ID, 0, eType, typTracking, gtypConnection))
+        Return clsTMS_Manifest.GetTMS_Manifest(typManifest.ID, gtypConnection)
+    End Function
 
-        Dim typCosting As New clsTransportMainCosting(gtypConnection) With {.Manifest = clsTMS_Manifest.GetTMS_Manifest(typManifest.ID, gtypConnection)}
+    ''' <summary>The enum values of the manifest's line statuses, in line order.</summary>
+    Private Shared Function LineStatuses(ByVal lManifestID As Long) As Integer()
+        Return gtypConnection.dbcConnector.GetDataSet("SELECT [Param].[NumField1] FROM [TMS_ManifestLine] INNER JOIN [Param] ON [Param].[ID] = [TMS_ManifestLine].[LineStatusID] WHERE [ManifestID] = @ID ORDER BY [TMS_ManifestLine].[ID]",
+                                                      "Table", New Hashtable From {{"@ID", lManifestID}}).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) CInt(r(0))).ToArray
+    End Function
+
+    <Fact>
+    Public Sub Manifest_IsCostedForItsCarrier()
+        StartOnNewDatabase("TransportManifestCostTest")
+        Dim lSubcontractorID As Long = SetUpCustomerAndCarrier()
+        Dim typManifest As cls_TMS_Manifest = ManifestOf(BookTwoLines(), e_ManifestType.Line_Haul, 2, lSubcontractorID)
+
+        Dim typCosting As New clsTransportMainCosting(gtypConnection) With {.Manifest = typManifest}
         Dim bCosted As Boolean = typCosting.Calculate()
         Dim sMessages As String = gchlHandler.GetMessageHistory()
         Assert.True(bCosted, sMessages)
         Assert.Equal(20D, typCosting.CarrierCost)
         Assert.True(sMessages = "", sMessages)
+    End Sub
+
+    <Fact>
+    Public Sub ConsignmentForACustomerOrder_NeedsItsReceiversLatestConfirmation_BeforeItsRun()
+        StartOnNewDatabase("TransportPreDeliveryTest")
+        SetUpCustomerAndCarrier()
+        Dim typConsignment As cls_TMS_Consignment = BookTwoLines()
+        Dim typManifest As cls_TMS_Manifest = ManifestOf(typConsignment, e_ManifestType.Consignment, 1, 0)
+        ' The receiver confirms deliveries in advance; the consignment carries customer order SO1.
+        Dim lReceiverID As Long = Exec("INSERT INTO [SenderReceiver] ([Code], [Name], [PreDeliveryConfirmation]) VALUES ('RCV1', 'Receiver', 1)")
+        Dim lOrderID As Long = Exec("INSERT INTO [CustomerOrder] ([OrderNo], [BackOrderNo]) VALUES ('SO1', '0')")
+        Exec("UPDATE [TMS_CNItemLine] SET [CustomerOrderLineID] = @Line", New Hashtable From {{"@Line", Exec("INSERT INTO [CustomerOrderLine] ([CustomerOrderID]) VALUES (@Order)", New Hashtable From {{"@Order", lOrderID}})}})
+        Exec("UPDATE [TMS_Consignment] SET [ReceiverID] = @Receiver", New Hashtable From {{"@Receiver", lReceiverID}})
+        Dim sDocuments As String = ""
+        Assert.False(clsPreDeliveryConfirmation.ValidatePrePickupDelivConfirmation(typManifest.ID, sDocuments, gtypConnection))
+        Assert.Equal(typConsignment.Consignment_Number & vbTab & "Cust. Order" & vbTab & "SO1-0" & vbNewLine, sDocuments)
+
+        ' A completed confirmation for a date in the run's range, then a later one still pending: the later one counts.
+        Dim lConfirmationID As Long = Exec("INSERT INTO [TMS_PreDeliveryConfirmation] ([ManifestID], [SenderReceiverID]) VALUES (@Manifest, @Receiver)", New Hashtable From {{"@Manifest", typManifest.ID}, {"@Receiver", lReceiverID}})
+        Dim sConfirm As String = "INSERT INTO [TMS_PreDeliveryConfirmationLine] ([PreDeliveryConfirmationID], [ReferenceTableID], [ReferenceTableTypeID], [ConfirmResultID], [ConfirmedDeliveryDate], [DateCreated]) " &
+                                 "SELECT @Confirmation, @Order, 1, [ID], @Today, @Created FROM [Param] WHERE [Param] = 'PREDELIVERY_CONFIRM_RESULT' AND [NumField1] = @Result"
+        For Each eResult As enumResult In {enumResult.Complete, enumResult.Pending}
+            Exec("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PREDELIVERY_CONFIRM_RESULT', @Result, @Result, @Result)", New Hashtable From {{"@Result", CInt(eResult)}})
+        Next
+        Exec(sConfirm, New Hashtable From {{"@Confirmation", lConfirmationID}, {"@Order", lOrderID}, {"@Today", Today}, {"@Created", Now.AddHours(-1)}, {"@Result", CInt(enumResult.Complete)}})
+        Assert.True(clsPreDeliveryConfirmation.ValidatePrePickupDelivConfirmation(typManifest.ID, sDocuments, gtypConnection))
+        Exec(sConfirm, New Hashtable From {{"@Confirmation", lConfirmationID}, {"@Order", lOrderID}, {"@Today", Today}, {"@Created", Now}, {"@Result", CInt(enumResult.Pending)}})
+        Assert.False(clsPreDeliveryConfirmation.ValidatePrePickupDelivConfirmation(typManifest.ID, sDocuments, gtypConnection))
+    End Sub
+
+    <Fact>
+    Public Sub CarrierWhosePostageIsPaid_IsReadBackSo()
+        StartOnNewDatabase("TransportCarrierTest")
+        Dim lSubcontractorID As Long = SetUpCustomerAndCarrier()
+        Assert.Equal(YesNoType.No, clsSubcontractor.GetSubcontractor(lSubcontractorID, gtypConnection).PostagePaid)
+        Exec("UPDATE [TMS_Subcontractor] SET [PostagePaid] = 1")
+        Assert.Equal(YesNoType.Yes, clsSubcontractor.GetSubcontractor(lSubcontractorID, gtypConnection).PostagePaid)
     End Sub
 
     <Fact>
