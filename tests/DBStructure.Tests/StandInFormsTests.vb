@@ -190,6 +190,84 @@ Public Class StandInFormsTests
     End Sub
 
     <Fact>
+    Public Sub PalletQueue_InsertsWithoutAColumnList_IntoATableWithAnIdentity_ThenUpdatesThatRow()
+        ' A handheld's pallet count for consignment 5, then a correction of it.
+        Dim sQueue As String = "INSERT INTO [PDA_ConsignmentPalletQueue] ([PDAUID], [ConsignmentID], [PalletCompanyID], [QtyIn], [QtyOut], [PalletTransferNo], [QtyExchange], [LastUserID]) " &
+                               "VALUES (@PDAUID, 5, 2, @QtyIn, 1, 'T1', 0, 0)"
+        Dim fnPallets As Func(Of String) = Function() String.Join(";", gtypConnection.dbcConnector.GetDataSet("SELECT [ID], [ConsignmentID], [PalletCompanyID], [QtyIn], [QtyOut], [PalletTransferNo] FROM [TMS_ConsignmentPallet]").Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(o) If(TypeOf o Is String, o, CDec(o))))))
+        Dim typPallets As New DBStructure.clsTMS_ConsignmentPallet
+        Insert(sQueue, New Hashtable From {{"@PDAUID", "P1"}, {"@QtyIn", 3}})
+        typPallets.ProcessPDAConsignmentPalletQueue(gtypConnection)
+        Assert.Equal("1 5 2 3 1 T1", fnPallets())
+        Insert(sQueue, New Hashtable From {{"@PDAUID", "P2"}, {"@QtyIn", 4}})
+        typPallets.ProcessPDAConsignmentPalletQueue(gtypConnection)
+        Assert.Equal("1 5 2 4 1 T1", fnPallets())
+        Assert.Equal(0, gtypConnection.dbcConnector.GetDataSet("SELECT [ID] FROM [PDA_ConsignmentPalletQueue]").Tables(0).Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub JournalFromDistribution_NumbersItsLinesRowByRow_ThroughAVariableInTheUpdate()
+        ' A journal's distribution: two amounts on account 11, one on account 12.
+        Dim lHeaderID As Long = Insert("INSERT INTO [FMS_JournalHeader] ([JournalDescription]) VALUES ('Depreciation')", Nothing)
+        For Each oRow As Object() In {New Object() {11, 5}, New Object() {12, -7}, New Object() {11, 2}}
+            Insert("INSERT INTO [FMS_DistributionDetail] ([JournalHeaderID], [GL_AccountID], [GL_LocationID], [Amount], [ExchangeRate]) VALUES (@Header, @Account, 1, @Amount, 1)",
+                   New Hashtable From {{"@Header", lHeaderID}, {"@Account", oRow(0)}, {"@Amount", oRow(1)}})
+        Next
+        Assert.True(gtypConnection.dbcConnector.ExecSQL(DBStructure.clsJournalDetail.GetSQL_SaveJournalDetailFromDistribution(lHeaderID, gtypConnection)), "" & gtypConnection.dbcConnector.GetErrorException?.Message)
+        Dim dtsLines As DataSet = gtypConnection.dbcConnector.GetDataSet("SELECT [JD].[JournalLineNo], [JD].[GL_AccountID], [JD].[Amount], (SELECT COUNT(*) FROM [FMS_DistributionDetail] AS [DD] WHERE [DD].[JournalLineID] = [JD].[ID]) FROM [FMS_JournalDetail] AS [JD] ORDER BY [JD].[GL_AccountID]")
+        Assert.Equal({"1 11 7 2", "2 12 -7 1"}, dtsLines.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(o) CDec(o)))))
+    End Sub
+
+    <Fact>
+    Public Sub SyncConfig_TakesTheServersTime_ChecksItsColumnsInTheCatalog_AndItsProcessesGetAGuidEach()
+        Dim typConfig As New DBStructure.cls_SyncConfig With {.FullClassName = "Param.SYNC_DIRECTION", .GUID = Guid.NewGuid(), .LastPostSyncID = 0, .LastGetSyncID = 0,
+                                                              .SyncColumns = New List(Of String) From {"Code", "Description", "Colour"}}
+        Assert.True(DBStructure.clsSyncConfig.InsertSyncConfig(typConfig, gtypConnection), gchlHandler.GetMessageHistory())
+        Dim dteSaved As Date = CDate(gtypConnection.dbcConnector.GetDataSet("SELECT [UpdateDateTimeOffset] FROM [SyncConfig]").Tables(0).Rows(0)(0))
+        Assert.True(Math.Abs((dteSaved - Now).TotalMinutes) < 1, dteSaved.ToString)
+
+        ' The Param table has a code and a description, but no colour.
+        Dim typResult = New DBStructure.clsSync().CheckSQLColumnsExists(gtypConnection, typConfig)
+        Assert.False(typResult.IsSuccessful)
+        Assert.Equal("DB table : Param does not have a column named : Colour" & vbCrLf, typResult.Message)
+        Assert.True(DBStructure.clsMELNEREX_View.ViewExists_InDB("StockOrderBatch", gtypConnection))
+        Assert.False(DBStructure.clsMELNEREX_View.ViewExists_InDB("Param", gtypConnection))
+
+        For iSequence As Integer = 1 To 2
+            Assert.True(DBStructure.clsSyncConfigProcess.InsertSyncConfigProcess(New DBStructure.cls_SyncConfigProcess With {.SyncConfigId = typConfig.ID, .SequenceNo = iSequence, .FullMethodName = "DBStructure.clsSync.CheckSQLColumnsExists"}, gtypConnection))
+        Next
+        Dim lstGuids As List(Of Guid) = gtypConnection.dbcConnector.GetDataSet("SELECT [GUID] FROM [SyncConfigProcess]").Tables(0).Rows.Cast(Of DataRow).Select(Function(r) Guid.Parse(r(0).ToString)).ToList
+        Assert.Equal(2, lstGuids.Distinct.Count)
+    End Sub
+
+    <Fact>
+    Public Sub StockOrderBookedOnAHandheld_IsMadeWithItsLine_AndItsStockPutOnOrder()
+        Assert.True(gsecSecurity.Login("admin", "admin", False))
+        Dim lPrincipalID As Long = Insert("INSERT INTO [WMS_Principal] ([CustomerID]) VALUES (0)", Nothing)
+        Dim lWarehouseID As Long = Insert("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES ('WH1', 'WH1')", Nothing)
+        Dim lBinID As Long = Insert("INSERT INTO [WMS_BinLocation] ([Code], [Description], [WarehouseID]) VALUES ('R-01', 'R-01', @WarehouseID)", New Hashtable From {{"@WarehouseID", lWarehouseID}})
+        Dim lProductID As Long = Insert("INSERT INTO [Product] ([Code], [ShortDescription], [LongDescription]) VALUES ('NUT', 'NUT', 'NUT')", Nothing)
+        Assert.True(DBStructure.clsProductWarehouse.InsertWMS_ProdWH(gtypConnection, New cls_WMS_ProdWH With {.ProductID = lProductID, .WarehouseID = lWarehouseID, .PrincipalID = lPrincipalID, .Active = YesNoType.Yes}))
+
+        ' A new order booked on a handheld (its own number 9001): ten of a batch expected in the receipt bin, none received yet.
+        Dim htValues As New Hashtable From {{"@PrincipalID", lPrincipalID}, {"@WarehouseID", lWarehouseID}, {"@ProductID", lProductID}, {"@BinID", lBinID},
+                                            {"@Type", CInt(eServerQueueReferenceType.Receipt)}, {"@Action", CInt(eServerQueueAction.ReceiptNew)}, {"@UserID", gchlHandler.UserID}}
+        Insert("INSERT INTO [ServerStockOrderReceipt] ([StockOrderID], [PrincipalID], [WarehouseID], [IsNew], [Reference], [CustomerReference], [Instructions], [DeliveryDocketNo]) " &
+               "VALUES (9001, @PrincipalID, @WarehouseID, 1, 'Booked', '', '', '')", htValues)
+        Insert("INSERT INTO [ServerStockOrderReceiptBatches] ([StockOrderID], [StockOrderLineID], [ProductID], [SerialBatch], [QtyOrdered], [QtyReceived], [BinLocationID], [ScannedFlag]) " &
+               "VALUES (9001, 0, @ProductID, 'B1', 10, 0, @BinID, 1)", htValues)
+        Insert("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [UserID]) VALUES (@Type, 9001, @Action, GETDATE(), @UserID)", htValues)
+        DBStructure.clsServerQueue.ProcessQueue(gtypConnection, Nothing, True)
+
+        Dim fnRows As Func(Of String, String()) = Function(sSQL) gtypConnection.dbcConnector.GetDataSet(sSQL).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(o) If(TypeOf o Is String, o, CDec(o))))).ToArray
+        Assert.Equal(New String() {}, fnRows("SELECT [LastError] FROM [ServerQueue]"))
+        Assert.Equal({DBStructure.clsParamVar.GetID(gtypConnection, "STOCK_ORDER_STATUS", eStockOrderStatus.Transferred) & " Booked"}, fnRows("SELECT [StatusID], [Reference] FROM [StockOrder]"))
+        Assert.Equal({"10 10 0 0"}, fnRows("SELECT [QtyOrdered], [SOHQtyOrdered], [QtyReceived], [SOHQtyReceived] FROM [StockOrderLine]"))
+        Assert.Equal({"10 0 B1 " & lBinID}, fnRows("SELECT [QtyOrdered], [QtyReceived], [SerialBatch], [BinLocationID] FROM [StockOrderBatchDetail] WHERE [StockOrderLineID] = (SELECT [ID] FROM [StockOrderLine])"))
+        Assert.Equal({"10"}, fnRows("SELECT [OnOrderQty] FROM [WMS_ProdWH]"))
+    End Sub
+
+    <Fact>
     Public Sub NewJob_TakesItsNumberOnAConnectionOfItsOwn_WhileTheJobsTransactionIsOpen()
         Insert("INSERT INTO [Param] ([Param], [Code], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES ('AUTO_NUMBER', 'COMMON_NUMBER', 4, 1, 'MFG_Job', 'JobNumber', 'J')", Nothing)
         Dim swWatch As Stopwatch = Stopwatch.StartNew()
