@@ -49,7 +49,7 @@ public enum e_TrackingStatus
     InTransitToDepot = 59, CNPOperational = 60, WaitingForDispatchOffsite = 61, DroppedOff = 62,
     DroppedOffSwap = 63, ScanOntoStage = 64, Loaded = 65, InTransit = 66, OnStageAtDepot = 67,
     ScanIntoDepotNM = 68, ScanOntoStageNM = 69, TransportValueAdded = Delivered, PickupPerformed = PickedUp,
-    BackloadPickupPerformed = PickedUp, DeliveryPerformed = Delivered, NotPickedUp = UnableToPickup, InProgress = 75,
+    BackloadPickupPerformed = PickedUp, DeliveryPerformed = PickedUp, NotPickedUp = UnableToPickup, InProgress = 75,
     PendingCancellation = 76, PartialCompleted = 77, PartialActive = 78,
     FollowThisIsCreated = 79, FollowThisIsPrinted = 80,
     Bagging = 81, Palletised = 82, ForSortation = 83, PartDelivered = 84, Received = 85,

@@ -30,6 +30,7 @@ Public Class TransportQueueTests
                 Next
                 Assert.True(.ExecSQL("INSERT INTO [Debtor] ([DebtorNo], [DebtorName]) VALUES ('QCUST', 'Queue customer')"))
                 _lDebtorID = .Identity
+                Assert.True(.ExecSQL("INSERT INTO [TMS_VehicleType] ([Code], [Description]) VALUES ('VAN', 'Van')"))
             End With
             _bBooked = True
         End If
@@ -69,9 +70,12 @@ Public Class TransportQueueTests
                                                     New Hashtable From {{"@ID", typConsignment.ID}, {"@DepotType", typTracking.DepotLocationID}, {"@Depot", DepotID("QMEL")}, {"@Date", Now},
                                                                         {"@AtDepot", clsParamVar.GetID(Connection, "TRACKING_STATUS", e_TrackingStatus.eAtDepot)}}))
         Assert.True(clsConsignmentPlanning.SplitConsignment(typConsignment.ID, False, Connection))
-        typManifest = New cls_TMS_Manifest With {.FromDepotID = DepotID("QMEL"), ._FromDepotCode = "QMEL", .ToDepotID = DepotID("QMEL"), .DateEntered = Today, .EstStartDateTime = Today, .EstFinishDateTime = Today.AddDays(1),
+        typManifest = New cls_TMS_Manifest With {.FromDepotID = DepotID("QMEL"), ._FromDepotCode = "QMEL", .ToDepotID = DepotID("QMEL"), .DateEntered = Today, .EstStartDateTime = Today, .EstFinishDateTime = Today.AddDays(1), .VehicleTypeID = 1,
                                                  .StatusID = clsParamVar.GetID(Connection, "MANIFEST_STATUS", e_ManifestStatus.NEW_MANIFEST)}
         Assert.True(clsTMS_Manifest.InsertTMS_Manifest(typManifest, Connection))
+        ' Its van, available.
+        Assert.True(Connection.dbcConnector.ExecSQL("INSERT INTO [Fleet] ([FleetNo], [FleetStatusID]) VALUES ('VAN' || @ID, @Available)", New Hashtable From {{"@ID", typManifest.ID}, {"@Available", clsParamVar.GetID(Connection, "VEHICLE_STATUS", eFleetStatus.Available)}}))
+        Assert.True(Connection.dbcConnector.ExecSQL("INSERT INTO [TMS_ManifestFleet] ([FleetID], [ManifestID]) VALUES (@Fleet, @ID)", New Hashtable From {{"@ID", typManifest.ID}, {"@Fleet", Connection.dbcConnector.Identity}}))
         Dim lstPlanningIDs As List(Of Long) = Connection.dbcConnector.GetDataSet("SELECT [ID] FROM [TMS_ConsignmentPlanning] WHERE [ConsignmentID] = @ID AND [InActualFlag] = 1 AND [CNItemLineID] > 0 ORDER BY [ID]", "Table",
                                                                                  New Hashtable From {{"@ID", typConsignment.ID}}).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) CLng(r("ID"))).ToList
         Assert.True(clsTMS_Manifest.SetConsignmentToManifest(1, lstPlanningIDs, typManifest.ID, 0, eType, typTracking, Connection))
@@ -83,6 +87,16 @@ Public Class TransportQueueTests
         Assert.True(Connection.dbcConnector.ExecSQL("INSERT INTO [ClientPreferences] ([GroupNameID], [FieldName], [DefaultID]) VALUES (0, @Name, @Yes)",
                                                     New Hashtable From {{"@Name", sPreference}, {"@Yes", clsYesNoVar.Yes(Connection)}}))
     End Sub
+
+    ''' <summary>The enum values of the manifest's line statuses.</summary>
+    Private Shared Function LineStatuses(ByVal lManifestID As Long) As Integer()
+        Return Connection.dbcConnector.GetDataSet("SELECT [Param].[NumField1] FROM [TMS_ManifestLine] INNER JOIN [Param] ON [Param].[ID] = [TMS_ManifestLine].[LineStatusID] WHERE [ManifestID] = @ID",
+                                                  "Table", New Hashtable From {{"@ID", lManifestID}}).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) CInt(r(0))).ToArray
+    End Function
+
+    Private Shared Function ManifestStatus(ByVal lManifestID As Long) As Integer
+        Return clsParamVar.GetEnum(Connection, "MANIFEST_STATUS", clsTMS_Manifest.GetTMS_Manifest(lManifestID, Connection).StatusID)
+    End Function
 
     Private Class ServiceUnderTest
         Inherits clsService
@@ -176,5 +190,55 @@ Public Class TransportQueueTests
         Assert.True(New clsServer().ProcessTalleRelTasks())
 
         Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount("SELECT * FROM [TMS_ManifestLine] WHERE [ManifestID] = " & typManifest.ID) = 0))
+    End Sub
+    <Fact>
+    Public Sub PDADeliveriesQueue_RecordsTheSignedPODOfARunsheetsItems_AndCompletesTheRunsheet()
+        Dim typRunsheet As cls_TMS_Manifest = Nothing
+        Dim typConsignment As cls_TMS_Consignment = BookOntoManifest(e_ManifestType.Delivery, typRunsheet)
+        ' The run is under way: its lines are active (as putting it in transit sets them).
+        Assert.True(clsTMS_Manifest.SetManifestLinesTrackingStatusTo(typRunsheet.ID, e_TrackingStatus.Active, e_TrackingStatus.Ready, e_ManifestType.Delivery, Connection))
+        ' The runsheet completes itself once every line is delivered (a manifest default).
+        With Connection.dbcConnector
+            Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description]) VALUES ('CLIENT_PREFERENCES_GROUPNAME', 'MANIFEST', 'Manifests')"))
+            Assert.True(.ExecSQL("INSERT INTO [ClientPreferences] ([GroupNameID], [FieldName], [DefaultID]) VALUES (@Group, 'AUTO_COMPLETE_MANIFEST', @Yes)", New Hashtable From {{"@Group", .Identity}, {"@Yes", clsYesNoVar.Yes(Connection)}}))
+        End With
+        clsParamVar.Reset(Connection, "CLIENT_PREFERENCES_GROUPNAME")
+        clsDefaultValueVar.ResetGroup(Connection, "MANIFEST")
+        ' The driver's handheld signed for both items.
+        Dim imgSignature As New Drawing.Bitmap(4, 2)
+        Dim stmSignature As New MemoryStream
+        imgSignature.Save(stmSignature, Drawing.Imaging.ImageFormat.Png)
+        Assert.True(Connection.dbcConnector.ExecSQL("INSERT INTO [PDA_UpdateQueue] ([PDAUID], [UserID], [DateSigned], [ReceivedBy], [SignatureImage]) VALUES ('PDA1-1', 1, @Now, 'J Smith', @Signature)",
+                                                    New Hashtable From {{"@Now", Now}, {"@Signature", stmSignature.ToArray}}))
+        For Each typItem As cls_TMS_CNItemLine In typConsignment.ConsignmentLines.Single.CNItemLines
+            Assert.True(Connection.dbcConnector.ExecSQL("INSERT INTO [PDA_UpdateQueueItems] ([PDAUID], [Barcode], [ManifestID], [ConsignmentID], [CNItemLineID]) VALUES ('PDA1-1', @Barcode, @Manifest, @ID, @Item)",
+                                                        New Hashtable From {{"@Barcode", typItem.Barcode}, {"@Manifest", typRunsheet.ID}, {"@ID", typConsignment.ID}, {"@Item", typItem.ID}}))
+        Next
+        TurnOn("PROCESS_PDA_DELIVERIES")
+
+        Assert.True(New clsServer().ProcessTalleRelTasks())
+
+        Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount("SELECT * FROM [PDA_UpdateQueue]") = 0))
+        Assert.True(ServerTests.WaitFor(Function() ManifestStatus(typRunsheet.ID) = e_ManifestStatus.Completed))
+        Assert.Equal(1, ServerTests.RowCount("SELECT * FROM [TMS_POD] WHERE [ReceivedBy] = 'J Smith' AND [SignatureImage] IS NOT NULL AND [ConsignmentID] = " & typConsignment.ID))
+        Assert.All(LineStatuses(typRunsheet.ID), Sub(iStatus) Assert.Equal(CInt(e_TrackingStatus.Completed), iStatus))
+        Assert.Equal(CInt(eConsignOperStatus.Delivered), clsParamVar.GetEnum(Connection, "CONSIGN_OPER_STATUS", clsConsignment.GetConsignment(typConsignment.ID, Connection, False, False).PhysicalStatusID))
+    End Sub
+
+    <Fact>
+    Public Sub AdvancedPickupsQueue_MarksTheItemsOfAProofOfPickupPickedUp()
+        Dim typManifest As cls_TMS_Manifest = Nothing
+        Dim typConsignment As cls_TMS_Consignment = BookOntoManifest(e_ManifestType.Pickup, typManifest)
+        Assert.True(clsTMS_Manifest.SetManifestLinesTrackingStatusTo(typManifest.ID, e_TrackingStatus.Active, e_TrackingStatus.Ready, e_ManifestType.Pickup, Connection))
+        ' The driver's handheld recorded the pickup of both items.
+        Assert.True(clsTMSPOP.InsertTMS_POP(New cls_TMSPOP With {.ConsignmentID = typConsignment.ID, .ManifestID = typManifest.ID, .ReasonNote = "Collected", .DateTime = Now}, Connection))
+        Assert.True(Connection.dbcConnector.ExecSQL("INSERT INTO [TMS_POP_CNItemLine] ([ManifestLineID], [CNItemLineID], [POPID]) SELECT [ID], [CNItemLineID], (SELECT MAX([ID]) FROM [TMS_POP]) FROM [TMS_ManifestLine] WHERE [ManifestID] = @Manifest",
+                                                    New Hashtable From {{"@Manifest", typManifest.ID}}))
+        TurnOn("PROCESS_ADVANCED_PICKUPS")
+
+        Assert.True(New clsServer().ProcessTalleRelTasks())
+
+        Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount("SELECT * FROM [TMS_POP] WHERE [ProcessedDatetime] IS NULL") = 0))
+        Assert.Equal({CInt(e_TrackingStatus.PickedUp), CInt(e_TrackingStatus.PickedUp)}, LineStatuses(typManifest.ID))
     End Sub
 End Class
