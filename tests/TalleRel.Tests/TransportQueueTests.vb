@@ -241,4 +241,72 @@ Public Class TransportQueueTests
         Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount("SELECT * FROM [TMS_POP] WHERE [ProcessedDatetime] IS NULL") = 0))
         Assert.Equal({CInt(e_TrackingStatus.PickedUp), CInt(e_TrackingStatus.PickedUp)}, LineStatuses(typManifest.ID))
     End Sub
+
+    <Fact>
+    Public Sub PalletsQueue_RecordsTheHandheldsPalletCountOfAConsignment()
+        Dim typManifest As cls_TMS_Manifest = Nothing
+        Dim typConsignment As cls_TMS_Consignment = BookOntoManifest(e_ManifestType.Delivery, typManifest)
+        Assert.True(Connection.dbcConnector.ExecSQL("INSERT INTO [PDA_ConsignmentPalletQueue] ([PDAUID], [ConsignmentID], [PalletCompanyID], [QtyIn], [QtyOut], [PalletTransferNo]) VALUES ('PAL' || @ID, @ID, 1, 3, 1, 'T1')",
+                                                    New Hashtable From {{"@ID", typConsignment.ID}}))
+        TurnOn("PROCESS_PDA_DELIVERIES")
+
+        Assert.True(New clsServer().ProcessTalleRelTasks())
+
+        Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount("SELECT * FROM [PDA_ConsignmentPalletQueue]") = 0))
+        Assert.Equal(1, ServerTests.RowCount("SELECT * FROM [TMS_ConsignmentPallet] WHERE [QtyIn] = 3 AND [QtyOut] = 1 AND [PalletTransferNo] = 'T1' AND [ConsignmentID] = " & typConsignment.ID))
+    End Sub
+
+    ''' <summary>The folder the server keeps photos of the directory type sType in (a setting of its machine), and a photo's bytes.</summary>
+    Private Shared Function PhotoFolder(ByVal sType As String, ByRef bytPhoto As Byte()) As String
+        Dim sFolder As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, sType)
+        For Each sFile As String In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*_PHOTO_1.jpeg", SearchOption.AllDirectories)
+            File.Delete(sFile)
+        Next
+        Assert.True(Connection.dbcConnector.ExecSQL("INSERT INTO [DirectoryConfig] ([DirectoryTypeID], [DirectoryPath]) SELECT [ID], @Folder FROM [Param] WHERE [Param] = 'DIRECTORY_TYPE' AND [Code] = @Type",
+                                                    New Hashtable From {{"@Folder", sFolder}, {"@Type", sType}}))
+        Dim stmPhoto As New MemoryStream
+        Call New Drawing.Bitmap(3, 3).Save(stmPhoto, Drawing.Imaging.ImageFormat.Jpeg)
+        bytPhoto = stmPhoto.ToArray
+        Return sFolder
+    End Function
+
+    <Fact>
+    Public Sub ConsignmentPhotosQueue_FilesAHandheldsPhotoOfAConsignment()
+        Dim typManifest As cls_TMS_Manifest = Nothing
+        Dim typConsignment As cls_TMS_Consignment = BookOntoManifest(e_ManifestType.Delivery, typManifest)
+        Dim bytPhoto As Byte() = Nothing
+        Dim sFolder As String = PhotoFolder("CONSIGNMENT_PHOTO", bytPhoto)
+        Assert.True(Connection.dbcConnector.ExecSQL("INSERT INTO [PDA_ConsignmentPhotoQueue] ([PDAUID], [ConsignmentID], [FileName], [FileContent], [LastUserID]) VALUES ('PH1', @ID, 'CN_PHOTO_1', @Photo, 1)",
+                                                    New Hashtable From {{"@ID", typConsignment.ID}, {"@Photo", bytPhoto}}))
+        TurnOn("PROCESS_CONSIGNMENTPHOTOS_QUEUE")
+
+        Assert.True(New clsServer().ProcessTalleRelTasks())
+
+        Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount("SELECT * FROM [PDA_ConsignmentPhotoQueue]") = 0))
+        Assert.Equal(1, ServerTests.RowCount("SELECT * FROM [TMS_ConsignmentPhotos] WHERE [PDAUID] = 'PH1' AND [FileName] LIKE '%CN_PHOTO_1.jpeg' AND [ConsignmentID] = " & typConsignment.ID))
+        ' The image is written where the row says (GDI+ under Mono takes the code's backslash into the file's name).
+        Assert.NotEmpty(Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*CN_PHOTO_1.jpeg", SearchOption.AllDirectories))
+    End Sub
+
+    <Fact>
+    Public Sub EventPhotosQueue_FilesAPhotoTakenWithAnItemsDeliveryScan()
+        Dim typManifest As cls_TMS_Manifest = Nothing
+        Dim typConsignment As cls_TMS_Consignment = BookOntoManifest(e_ManifestType.Delivery, typManifest)
+        Dim sBarcode As String = typConsignment.ConsignmentLines.Single.CNItemLines(0).Barcode
+        Dim bytPhoto As Byte() = Nothing
+        Dim sFolder As String = PhotoFolder("EVENTSCANNING_PHOTO", bytPhoto)
+        ' The handheld's delivery scan of the item, and the photo taken with it.
+        Dim htbScan As New Hashtable From {{"@ID", typConsignment.ID}, {"@Manifest", typManifest.ID}, {"@Barcode", sBarcode}, {"@Photo", bytPhoto}, {"@Delivery", CInt(eBarcodeScanAction.Delivery)}}
+        Assert.True(Connection.dbcConnector.ExecSQL("INSERT INTO [BarcodeScanLog] ([Barcode], [ManifestID], [ConsignmentID], [ScanActionID]) SELECT @Barcode, @Manifest, @ID, [ID] FROM [Param] WHERE [Param] = 'BARCODE_SCAN_ACTION' AND [NumField1] = @Delivery", htbScan))
+        Assert.True(Connection.dbcConnector.ExecSQL("INSERT INTO [PDA_EventScanningPhotoQueue] ([PDAUID], [ConsignmentID], [ManifestID], [Barcode], [ScanActionID], [FileName], [FileContent], [LastUserID]) " &
+                                                    "VALUES ('EV1', @ID, @Manifest, @Barcode, @Delivery, 'EV_PHOTO_1', @Photo, 1)", htbScan))
+        TurnOn("PROCESS_EVENTPHOTOS_QUEUE")
+
+        Assert.True(New clsServer().ProcessTalleRelTasks())
+
+        Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount("SELECT * FROM [PDA_EventScanningPhotoQueue]") = 0))
+        Assert.Equal(1, ServerTests.RowCount("SELECT * FROM [EventScanningPhotos] WHERE [PDAUID] = 'EV1' AND [Barcode] = '" & sBarcode & "' AND [FileName] LIKE '%EV_PHOTO_1.jpeg'"))
+        ' The image is written where the row says (GDI+ under Mono takes the code's backslash into the file's name).
+        Assert.NotEmpty(Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*EV_PHOTO_1.jpeg", SearchOption.AllDirectories))
+    End Sub
 End Class
