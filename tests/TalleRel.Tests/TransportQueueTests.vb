@@ -309,4 +309,27 @@ Public Class TransportQueueTests
         ' The image is written where the row says (GDI+ under Mono takes the code's backslash into the file's name).
         Assert.NotEmpty(Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*EV_PHOTO_1.jpeg", SearchOption.AllDirectories))
     End Sub
+
+    <Fact>
+    Public Sub RepicksQueue_MovesAnOrdersReservationOffABinShortOfStock_ToOneWithStockFree()
+        ' Product 7 in two bins of warehouse 1: bin 1 holds 2 but has 5 reserved for the order, bin 2 holds 10 free.
+        Dim lBin As Func(Of Integer, Integer, Integer, Long) = Function(iBin, iSOH, iReserved)
+                                                                   Assert.True(Connection.dbcConnector.ExecSQL("INSERT INTO [WMS_ProdWHBatchBin] ([PrincipalID], [ProductID], [WarehouseID], [BinLocationID], [SOHQty], [ReservedQty]) VALUES (1, 7, 1, @Bin, @SOH, @Reserved)",
+                                                                                                               New Hashtable From {{"@Bin", iBin}, {"@SOH", iSOH}, {"@Reserved", iReserved}}))
+                                                                   Return Connection.dbcConnector.Identity
+                                                               End Function
+        Dim lShortBinID As Long = lBin(1, 2, 5)
+        Dim lFreeBinID As Long = lBin(2, 10, 0)
+        Assert.True(Connection.dbcConnector.ExecSQL("INSERT INTO [CustomerOrder] ([OrderNo]) VALUES ('REPICK1')"))
+        Dim lOrderID As Long = Connection.dbcConnector.Identity
+        Assert.True(Connection.dbcConnector.ExecSQL("INSERT INTO [CustomerOrderBatchDetail] ([CustomerOrderID], [ProductID], [ProdWHBatchBinID], [SOHQtyShipped]) VALUES (@Order, 7, @Bin, 5)", New Hashtable From {{"@Order", lOrderID}, {"@Bin", lShortBinID}}))
+        Assert.True(Connection.dbcConnector.ExecSQL("INSERT INTO [PDA_RepickQueue] ([CustomerOrderID], [WhenLogged]) VALUES (@Order, @Now)", New Hashtable From {{"@Order", lOrderID}, {"@Now", Now}}))
+        TurnOn("PROCESS_OVER_RESERVED_STOCK")
+
+        Assert.True(New clsServer().ProcessTalleRelTasks())
+
+        Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount("SELECT * FROM [PDA_RepickQueue]") = 0))
+        Assert.Equal(1, ServerTests.RowCount("SELECT * FROM [CustomerOrderBatchDetail] WHERE [CustomerOrderID] = " & lOrderID & " AND [ProdWHBatchBinID] = " & lFreeBinID))
+        Assert.Equal(2, ServerTests.RowCount("SELECT * FROM [WMS_ProdWHBatchBin] WHERE (ID = " & lShortBinID & " AND [ReservedQty] = 0) OR (ID = " & lFreeBinID & " AND [ReservedQty] = 5)"))
+    End Sub
 End Class
