@@ -32,17 +32,14 @@ Public Class ClientTests
             Assert.True(frmGroup.IsWebGroup)
             Assert.Equal("frmWebFunctionGroup_Edit", frmGroup.Name)
             Assert.IsType(Of DBStructure.frmPricing_Listing)(frmMain.GetForm("mnupricing_listing"))
-            Assert.Null(frmMain.GetForm("mnuIMS_Product_Listbox"))
+            Assert.Null(frmMain.GetForm("mnuUnknown_Listbox"))
         End Using
     End Sub
 
     <Fact>
     Public Sub Menu_OpensOnlyWhatTheUsersFunctionGroupsAllow()
-        Dim sHash As String = "clerk" & ChrW(&HFD) & "pw"
-        Assert.True(New CommonLibrary.Encryption("CommonLibrary.Encryption").HashText(sHash))
+        AddUser("clerk", "pw", 1)
         With gtypConnection.dbcConnector
-            Assert.True(.ExecSQL("INSERT INTO [User] ([Username], [Active], [PasswordHash], [RestrictWarehouses]) VALUES (@Username, 1, @Hash, 0)",
-                                 New Hashtable From {{"@Username", "clerk"}, {"@Hash", sHash}}))
             Assert.True(.ExecSQL("INSERT INTO [UserGroup] ([Code]) VALUES ('CLERKS')"))
             Assert.True(.ExecSQL("INSERT INTO [FunctionGroup] ([Code]) VALUES ('USERS')"))
             Assert.True(.ExecSQL("INSERT INTO [Function] ([Code]) VALUES ('mnuUserListing')"))
@@ -78,6 +75,181 @@ Public Class ClientTests
             Assert.DoesNotContain("second entry", lstShown())
             frmLog.Close()
         End Using
+    End Sub
+
+    ''' <summary>A user as the user screen stores one: its password hashed with the username.</summary>
+    Private Shared Sub AddUser(ByVal sUsername As String, ByVal sPassword As String, ByVal iActive As Integer)
+        Dim sHash As String = sUsername & ChrW(&HFD) & sPassword
+        Assert.True(New CommonLibrary.Encryption("CommonLibrary.Encryption").HashText(sHash))
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [User] ([Username], [Active], [PasswordHash], [RestrictWarehouses]) VALUES (@Username, @Active, @Hash, 0)",
+                                                        New Hashtable From {{"@Username", sUsername}, {"@Active", iActive}, {"@Hash", sHash}}))
+    End Sub
+
+    ''' <summary>Runs acnForm once on the first shown form of type T (a modal dialog the code under test opens).</summary>
+    Private Shared Sub WhenShown(Of T As Form)(ByVal acnForm As Action(Of T))
+        Dim hndIdle As EventHandler = Nothing
+        hndIdle = Sub()
+                      Dim frmShown As T = Application.OpenForms.OfType(Of T).FirstOrDefault(Function(frm) frm.Visible)
+                      If frmShown Is Nothing Then Exit Sub
+                      RemoveHandler Application.Idle, hndIdle
+                      acnForm(frmShown)
+                  End Sub
+        AddHandler Application.Idle, hndIdle
+    End Sub
+
+    <Fact>
+    Public Sub Browse_ListsTheNamesTableRows_AndFillsTheBoxWithTheChosenOne()
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [Debtor] ([DebtorNo], [DebtorName]) VALUES ('CUST01', 'Harbour Foods'), ('CUST02', 'Northside Traders')"))
+        Assert.True(gsecSecurity.Login("admin", "admin", False))
+        Using frmMain As New frmMenu
+            gchlHandler.ApplicationObject = frmMain
+            Dim frmPromotion As Form = frmMain.GetMenuForm("mnupromotionprice", True)
+            Dim txtCustomer As LANTAVIA_DX_Controls.LANTAVIA_DX_Textbox_Advanced = frmPromotion.Controls.Find("txtCustomer", True).Single
+            Dim lstShown As New List(Of String)
+            WhenShown(Of frmBrowseListing)(Sub(frmListing)
+                                               Dim dgvRows As DataGridView = frmListing.Controls.Find("grdListing", True).Single.Controls.OfType(Of DataGridView).Single
+                                               lstShown.AddRange(dgvRows.Rows.Cast(Of DataGridViewRow).Select(Function(dgr) dgr.Cells.Cast(Of DataGridViewCell).Where(Function(dgc) dgc.Visible).Select(Function(dgc) dgc.FormattedValue.ToString).Aggregate(Function(a, b) a & " " & b)))
+                                               dgvRows.CurrentCell = dgvRows.Rows(1).Cells.Cast(Of DataGridViewCell).First(Function(dgc) dgc.Visible)
+                                               CType(frmListing.Controls.Find("btnOK", True).Single, Button).PerformClick()
+                                           End Sub)
+            txtCustomer.LookupCode(True)
+            Assert.Equal({"CUST01 Harbour Foods", "CUST02 Northside Traders"}, lstShown)
+            Assert.Equal("CUST02", txtCustomer.Text)
+            Assert.Equal(2L, txtCustomer.ID)
+            frmPromotion.Close()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Login_RefusesAnInactiveUser()
+        AddUser("leaver", "pw", 0)
+        Dim iShown As Integer = 0
+        ' Each showing of the login is answered once: the inactive user's name and password, then Cancel.
+        Dim hndIdle As EventHandler = Sub()
+                                          Dim frmShown As frmLogin = Application.OpenForms.OfType(Of frmLogin).FirstOrDefault(Function(frm) frm.Visible)
+                                          If frmShown Is Nothing OrElse frmShown.Tag IsNot Nothing Then Exit Sub
+                                          iShown += 1
+                                          frmShown.Tag = iShown
+                                          frmShown.txtUsername.Text = "leaver"
+                                          frmShown.txtPassword.Text = "pw"
+                                          frmShown.BeginInvoke(Sub()
+                                                                   frmShown.Tag = Nothing
+                                                                   frmShown.DialogResult = If(iShown = 1, DialogResult.OK, DialogResult.Cancel)
+                                                               End Sub)
+                                      End Sub
+        AddHandler Application.Idle, hndIdle
+        Try
+            gchlHandler.GetMessageHistory()
+            Assert.False(Mod_Start.Login())
+        Finally
+            RemoveHandler Application.Idle, hndIdle
+        End Try
+        Assert.Equal(2, iShown)
+        Assert.Contains("not active", gchlHandler.GetMessageHistory())
+    End Sub
+
+    <Fact>
+    Public Sub Start_CreatesLogDat_SoTheHandlerLogsErrors()
+        LogSystem.clsGlobal.gdbcConnector.CloseDatabase()
+        File.Delete(Path.Combine(_sFolder, "Log.dat"))
+        Assert.True(Mod_Start.Initialise())
+        gchlHandler.SuppressMessages = True
+        Assert.True(File.Exists(Path.Combine(_sFolder, "Log.dat")))
+        gchlHandler.Err_Handler("ClientTests", New Exception("a logged error"))
+        Dim dtsLog As DataSet = LogSystem.clsGlobal.gdbcConnector.GetDataSet("SELECT [Description] FROM [SystemLog]")
+        Assert.Contains(dtsLog.Tables(0).Rows.Cast(Of DataRow), Function(drw) drw("Description").ToString.Contains("a logged error"))
+    End Sub
+
+    <Fact>
+    Public Sub TextSelection_RefusesAnEmptyText_WithTheMessagesText()
+        Assert.True(gsecSecurity.Login("admin", "admin", False))
+        Using frmMain As New frmMenu
+            gchlHandler.ApplicationObject = frmMain
+            Dim frmText As DBStructure.frmTextSelection = frmMain.GetMenuForm("mnutextselection", True)
+            Dim btnSave As Button = frmText.Controls.Find("btnSave", True).Single
+            gchlHandler.GetMessageHistory()
+            btnSave.PerformClick()
+            Assert.False(frmText.Successful)
+            Assert.True(frmText.Visible)
+            Dim sShown As String = gchlHandler.GetMessageHistory()
+            Assert.DoesNotContain("stdEmptyInvalid", sShown)
+            Assert.Contains(frmText.SelectionText, sShown)
+            frmText.Controls.Find("txtText", True).Single.Text = "Damaged"
+            btnSave.PerformClick()
+            Assert.True(frmText.Successful)
+            Assert.Equal("Damaged", frmText.EnteredText)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Menu_ChangePasswordIsDisposedOnceClosed_AndNoLineOpensABareDialog()
+        Assert.True(gsecSecurity.Login("admin", "admin", False))
+        Using frmMain As New frmMenu
+            gchlHandler.ApplicationObject = frmMain
+            frmMain.Show()
+            Dim lstScreens As ListBox = frmMain.Controls.OfType(Of ListBox).Single
+            Dim lstLines As List(Of String) = lstScreens.Items.Cast(Of Object).Select(Function(oItem) lstScreens.GetItemText(oItem)).ToList
+            Assert.DoesNotContain("Question Box", lstLines)
+            Assert.DoesNotContain("Get Value", lstLines)
+            Assert.DoesNotContain("Function - Entry", lstLines)
+            Dim frmPassword As Form = Nothing
+            WhenShown(Of BrataTec.frmChangePassword)(Sub(frmShown)
+                                                          frmPassword = frmShown
+                                                          frmShown.Close()
+                                                      End Sub)
+            lstScreens.SelectedIndex = lstLines.IndexOf("Change Password")
+            frmMain.OpenScreen()
+            Assert.True(frmPassword.IsDisposed)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CustomerRatePrinting_AsksForTheCustomer_AndItsReportHoldsTheCustomersPrices()
+        ' A customer-and-product pricing header (its tables' type enums: debtor 1, product 11, each made when the seed lacks it) pricing both products for CUST02.
+        Dim sTable As String = "(SELECT MIN(T.[ID]) FROM [Param] AS T INNER JOIN [Param] AS E ON E.[ID] = T.[NumField1] WHERE T.[Param] = 'PRICING_TABLE' AND E.[NumField1] = {0})"
+        For Each sSQL As String In {"INSERT INTO [Debtor] ([DebtorNo], [DebtorName]) VALUES ('CUST01', 'Harbour Foods'), ('CUST02', 'Northside Traders')",
+                                    "INSERT INTO [Product] ([Code], [LongDescription]) VALUES ('PRD01', 'Olive oil 1L'), ('PRD02', 'Rice 5kg')",
+                                    "INSERT INTO [Param] ([Param], [Code], [NumField1]) SELECT 'PRICING_TABLE_TYPE_ENUM', '1', 1 WHERE NOT EXISTS (SELECT 1 FROM [Param] WHERE [Param] = 'PRICING_TABLE_TYPE_ENUM' AND [NumField1] = 1)",
+                                    "INSERT INTO [Param] ([Param], [Code], [NumField1]) SELECT 'PRICING_TABLE_TYPE_ENUM', '11', 11 WHERE NOT EXISTS (SELECT 1 FROM [Param] WHERE [Param] = 'PRICING_TABLE_TYPE_ENUM' AND [NumField1] = 11)",
+                                    "INSERT INTO [Param] ([Param], [Code], [NumField1]) SELECT 'PRICING_TABLE', E.[Code], E.[ID] FROM [Param] AS E WHERE E.[Param] = 'PRICING_TABLE_TYPE_ENUM' AND E.[NumField1] IN (1, 11) AND NOT EXISTS (SELECT 1 FROM [Param] AS T WHERE T.[Param] = 'PRICING_TABLE' AND T.[NumField1] = E.[ID])",
+                                    "INSERT INTO [PricingHeader] ([PricingTableTypeID_1], [PricingTableID_1], [PricingTableTypeID_2], [PricingTableID_2]) SELECT " & String.Format(sTable, 1) & ", 2, " & String.Format(sTable, 11) & ", [ID] FROM [Product]",
+                                    "INSERT INTO [PricingEffectiveDate] ([PricingHeaderID], [EffectiveDate], [FixedValue]) SELECT [ID], '20260101', 10 + [ID] FROM [PricingHeader]"}
+            Assert.True(gtypConnection.dbcConnector.ExecSQL(sSQL), sSQL)
+        Next
+        Assert.True(gsecSecurity.Login("admin", "admin", False))
+        Using frmMain As New frmMenu
+            gchlHandler.ApplicationObject = frmMain
+            frmMain.Show()
+            Dim lstScreens As ListBox = frmMain.Controls.OfType(Of ListBox).Single
+            Dim sAsked As String = Nothing
+            WhenShown(Of DBStructure.frmCustomerPriceListPrinting)(Sub(frmShown)
+                                                                      sAsked = frmShown.Text
+                                                                      CType(frmShown.Controls.Find("btnExit", True).Single, Button).PerformClick()
+                                                                  End Sub)
+            lstScreens.SelectedIndex = lstScreens.Items.Cast(Of Object).Select(Function(oItem) lstScreens.GetItemText(oItem)).ToList.IndexOf("Customer Rate Printing")
+            frmMain.OpenScreen()
+            Assert.Equal("Customer Price List", sAsked)
+        End Using
+        ' The report CustomerPricingPrinting.PrintPriceList prints for CUST02, with its conditions.
+        Dim dtsReport As DataSet = Nothing
+        Dim sReportXML As String = ""
+        Assert.True(DBStructure.clsPrinting.GetPrintingData("PRICING_CUSTOMER_RATES", dtsReport, sReportXML, New Hashtable, gtypConnection,
+                                                            New Hashtable From {{"%customerid%", 2}, {"%date_effective%", gtypConnection.dbcConnector.Date2SQL(Today)},
+                                                                                {"%datefrom_fordisplay%", gtypConnection.dbcConnector.Date2SQL(Today)}, {"%dateto_fordisplay%", gtypConnection.dbcConnector.Date2SQL(Today)},
+                                                                                {"%pricing_condition%", ""}}))
+        Assert.Contains("%PRODUCT_CODE%", sReportXML)
+        Assert.Equal({"PRD01 11", "PRD02 12"}, dtsReport.Tables(0).Rows.Cast(Of DataRow).Select(Function(drw) drw("PRODUCT_CODE").ToString & " " & Val(drw("PRICE").ToString)))
+        Assert.Equal("Northside Traders", dtsReport.Tables(0).Rows(0)("CUSTOMER_NAME"))
+    End Sub
+
+    <Fact>
+    Public Sub Messages_ShowTheirTexts_NotTheirKeys()
+        ' The fresh database has no TAX rows: the default tax class reports that its code is not set up.
+        gchlHandler.GetMessageHistory()
+        DBStructure.clsTax.GetDefaultTaxClass(gtypConnection)
+        Dim sShown As String = gchlHandler.GetMessageHistory()
+        Assert.Contains("is not set up", sShown)
+        Assert.DoesNotContain("clsTax_1", sShown)
     End Sub
 
 End Class
