@@ -332,4 +332,22 @@ Public Class TransportQueueTests
         Assert.Equal(1, ServerTests.RowCount("SELECT * FROM [CustomerOrderBatchDetail] WHERE [CustomerOrderID] = " & lOrderID & " AND [ProdWHBatchBinID] = " & lFreeBinID))
         Assert.Equal(2, ServerTests.RowCount("SELECT * FROM [WMS_ProdWHBatchBin] WHERE (ID = " & lShortBinID & " AND [ReservedQty] = 0) OR (ID = " & lFreeBinID & " AND [ReservedQty] = 5)"))
     End Sub
+
+    <Fact>
+    Public Sub DataWizardSchedule_RunsAReportDueNow_AndStampsItsRun()
+        ' A data wizard report scheduled for today, a minute ago (with neither recipients nor an export folder).
+        With Connection.dbcConnector
+            Assert.True(.ExecSQL("INSERT INTO [MELNEREX_Report] ([Name]) VALUES ('Depots')"))
+            Assert.True(.ExecSQL("INSERT INTO [TaskSchedule] ([TaskType], [ReferenceID], [Description], [Enabled]) VALUES (38, @Report, 'Depots daily', 1)", New Hashtable From {{"@Report", .Identity}}))
+            Dim lScheduleID As Long = .Identity
+            Assert.True(.ExecSQL("INSERT INTO [TaskScheduleDayTime] ([TaskScheduleID], [DayOfWeek], [TimeFrom]) VALUES (@Schedule, @Day, @Time)",
+                                 New Hashtable From {{"@Schedule", lScheduleID}, {"@Day", CInt(Now.DayOfWeek)}, {"@Time", Now.AddMinutes(-1).ToString("HH:mm:ss")}}))
+
+            Using typScheduler As New cls_MELNEREX_Schedule(Connection)
+                typScheduler.ProcessMELNEREXSchedule(0)
+            End Using
+
+            Assert.Equal(1, ServerTests.RowCount("SELECT * FROM [TaskSchedule] WHERE [DateLastRun] IS NOT NULL AND [DateLastRunCompleted] IS NOT NULL AND [ID] = " & lScheduleID))
+        End With
+    End Sub
 End Class
