@@ -200,6 +200,26 @@ Public Class TransportJobTests
                                                       "Table", New Hashtable From {{"@ID", lManifestID}}).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) CInt(r(0))).ToArray
     End Function
 
+    <Fact(Skip:="Waits for the stand-in to run an UPDATE .. FROM whose target is joined after the first source, with a LEFT JOIN after it (clsTMS_Manifest.3.vb GetSQL_MainManifestContainerLinesToActive, which every SetManifestToInTransit sends)")>
+    Public Sub Manifest_GoesInTransit_Arrives_AndIsCompleted()
+        StartOnNewDatabase("TransportManifestRunTest")
+        SetUpCustomerAndCarrier()
+        Dim typManifest As cls_TMS_Manifest = ManifestOf(BookTwoLines(), e_ManifestType.Line_Haul, 2, 0)
+
+        Assert.True(clsTMS_Manifest.SetManifestToInTransit(gtypConnection, typManifest.ID), gchlHandler.GetMessageHistory())
+        Assert.Equal(CInt(e_ManifestStatus.InTransit), clsParamVar.GetEnum(gtypConnection, "MANIFEST_STATUS", clsTMS_Manifest.GetTMS_Manifest(typManifest.ID, gtypConnection).StatusID))
+        Assert.All(LineStatuses(typManifest.ID), Sub(iStatus) Assert.Equal(CInt(e_TrackingStatus.Active), iStatus))
+        ' Each item has its next leg proposed at the Melbourne depot.
+        Assert.Equal(4, gtypConnection.dbcConnector.GetDataSet("SELECT * FROM [TMS_ConsignmentPlanning] AS P INNER JOIN [TMS_ManifestLine] AS L ON L.[NextPlanningID] = P.[ID] WHERE P.[LocationReferenceID] = 2 AND P.[InProposedFlag] = 1").Tables(0).Rows.Count)
+
+        Assert.True(clsTMS_Manifest.SetManifestToArrived(typManifest.ID, gtypConnection), gchlHandler.GetMessageHistory())
+        Assert.True(clsTMSPOD.AutoCompleteManifests(New List(Of Long) From {typManifest.ID}, gtypConnection), gchlHandler.GetMessageHistory())
+        Assert.Equal(CInt(e_ManifestStatus.Completed), clsParamVar.GetEnum(gtypConnection, "MANIFEST_STATUS", clsTMS_Manifest.GetTMS_Manifest(typManifest.ID, gtypConnection).StatusID))
+        Assert.All(LineStatuses(typManifest.ID), Sub(iStatus) Assert.Equal(CInt(e_TrackingStatus.Completed), iStatus))
+        Dim sMessages As String = gchlHandler.GetMessageHistory()
+        Assert.True(sMessages = "", sMessages)
+    End Sub
+
     <Fact>
     Public Sub Manifest_IsCostedForItsCarrier()
         StartOnNewDatabase("TransportManifestCostTest")

@@ -191,6 +191,20 @@ Public Class TransportQueueTests
 
         Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount("SELECT * FROM [TMS_ManifestLine] WHERE [ManifestID] = " & typManifest.ID) = 0))
     End Sub
+    <Fact(Skip:="Waits for the stand-in to run an UPDATE .. FROM whose target is joined after the first source, with a LEFT JOIN after it (clsTMS_Manifest.3.vb GetSQL_MainManifestContainerLinesToActive, which every SetManifestToInTransit sends)")>
+    Public Sub ManifestQueue_PutsAManifestInTransit_AsItsDriversHandheldQueuedIt()
+        Dim typManifest As cls_TMS_Manifest = Nothing
+        BookOntoManifest(e_ManifestType.Line_Haul, typManifest)
+        Assert.True(Connection.dbcConnector.ExecSQL("INSERT INTO [PDA_ManifestQueue] ([ManifestID], [UpdateType], [UserID], [WhenQueued]) VALUES (@ID, @Type, 1, @When)",
+                                                    New Hashtable From {{"@ID", typManifest.ID}, {"@Type", CInt(e_ManifestQueueAction.MakeInTransit)}, {"@When", Now.AddMinutes(-1)}}))
+
+        Assert.True(New clsServer().ProcessTalleRelTasks())
+
+        Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount("SELECT * FROM [PDA_ManifestQueue]") = 0))
+        Assert.Equal(CInt(e_ManifestStatus.InTransit), ManifestStatus(typManifest.ID))
+        Assert.All(LineStatuses(typManifest.ID), Sub(iStatus) Assert.Equal(CInt(e_TrackingStatus.Active), iStatus))
+    End Sub
+
     <Fact>
     Public Sub PDADeliveriesQueue_RecordsTheSignedPODOfARunsheetsItems_AndCompletesTheRunsheet()
         Dim typRunsheet As cls_TMS_Manifest = Nothing
