@@ -205,6 +205,17 @@ Public Class TransportQueueTests
         Assert.All(LineStatuses(typManifest.ID), Sub(iStatus) Assert.Equal(CInt(e_TrackingStatus.Active), iStatus))
     End Sub
 
+    ''' <summary>A handheld's proof of delivery of the consignment's items on the manifest lManifestID (0 for none), signed by J Smith; the queue turned on.</summary>
+    Private Shared Sub QueuePOD(ByVal sPDAUID As String, ByVal typConsignment As cls_TMS_Consignment, ByVal lManifestID As Long, ByVal bytSignature As Byte())
+        Assert.True(Connection.dbcConnector.ExecSQL("INSERT INTO [PDA_UpdateQueue] ([PDAUID], [UserID], [DateSigned], [ReceivedBy], [SignatureImage]) VALUES (@PDAUID, 1, @Now, 'J Smith', @Signature)",
+                                                    New Hashtable From {{"@PDAUID", sPDAUID}, {"@Now", Now}, {"@Signature", If(bytSignature, CObj(DBNull.Value))}}))
+        For Each typItem As cls_TMS_CNItemLine In typConsignment.ConsignmentLines.Single.CNItemLines
+            Assert.True(Connection.dbcConnector.ExecSQL("INSERT INTO [PDA_UpdateQueueItems] ([PDAUID], [Barcode], [ManifestID], [ConsignmentID], [CNItemLineID]) VALUES (@PDAUID, @Barcode, @Manifest, @ID, @Item)",
+                                                        New Hashtable From {{"@PDAUID", sPDAUID}, {"@Barcode", typItem.Barcode}, {"@Manifest", lManifestID}, {"@ID", typConsignment.ID}, {"@Item", typItem.ID}}))
+        Next
+        TurnOn("PROCESS_PDA_DELIVERIES")
+    End Sub
+
     <Fact>
     Public Sub PDADeliveriesQueue_RecordsTheSignedPODOfARunsheetsItems_AndCompletesTheRunsheet()
         Dim typRunsheet As cls_TMS_Manifest = Nothing
@@ -219,16 +230,9 @@ Public Class TransportQueueTests
         clsParamVar.Reset(Connection, "CLIENT_PREFERENCES_GROUPNAME")
         clsDefaultValueVar.ResetGroup(Connection, "MANIFEST")
         ' The driver's handheld signed for both items.
-        Dim imgSignature As New Drawing.Bitmap(4, 2)
         Dim stmSignature As New MemoryStream
-        imgSignature.Save(stmSignature, Drawing.Imaging.ImageFormat.Png)
-        Assert.True(Connection.dbcConnector.ExecSQL("INSERT INTO [PDA_UpdateQueue] ([PDAUID], [UserID], [DateSigned], [ReceivedBy], [SignatureImage]) VALUES ('PDA1-1', 1, @Now, 'J Smith', @Signature)",
-                                                    New Hashtable From {{"@Now", Now}, {"@Signature", stmSignature.ToArray}}))
-        For Each typItem As cls_TMS_CNItemLine In typConsignment.ConsignmentLines.Single.CNItemLines
-            Assert.True(Connection.dbcConnector.ExecSQL("INSERT INTO [PDA_UpdateQueueItems] ([PDAUID], [Barcode], [ManifestID], [ConsignmentID], [CNItemLineID]) VALUES ('PDA1-1', @Barcode, @Manifest, @ID, @Item)",
-                                                        New Hashtable From {{"@Barcode", typItem.Barcode}, {"@Manifest", typRunsheet.ID}, {"@ID", typConsignment.ID}, {"@Item", typItem.ID}}))
-        Next
-        TurnOn("PROCESS_PDA_DELIVERIES")
+        Call New Drawing.Bitmap(4, 2).Save(stmSignature, Drawing.Imaging.ImageFormat.Png)
+        QueuePOD("PDA1-1", typConsignment, typRunsheet.ID, stmSignature.ToArray)
 
         Assert.True(New clsServer().ProcessTalleRelTasks())
 
@@ -236,6 +240,20 @@ Public Class TransportQueueTests
         Assert.True(ServerTests.WaitFor(Function() ManifestStatus(typRunsheet.ID) = e_ManifestStatus.Completed))
         Assert.Equal(1, ServerTests.RowCount("SELECT * FROM [TMS_POD] WHERE [ReceivedBy] = 'J Smith' AND [SignatureImage] IS NOT NULL AND [ConsignmentID] = " & typConsignment.ID))
         Assert.All(LineStatuses(typRunsheet.ID), Sub(iStatus) Assert.Equal(CInt(e_TrackingStatus.Completed), iStatus))
+        Assert.Equal(CInt(eConsignOperStatus.Delivered), clsParamVar.GetEnum(Connection, "CONSIGN_OPER_STATUS", clsConsignment.GetConsignment(typConsignment.ID, Connection, False, False).PhysicalStatusID))
+    End Sub
+
+    <Fact>
+    Public Sub PDADeliveriesQueue_DeliversAConsignmentSignedForOffAnyRun_ThroughItsProcedure()
+        Dim typRunsheet As cls_TMS_Manifest = Nothing
+        Dim typConsignment As cls_TMS_Consignment = BookOntoManifest(e_ManifestType.Delivery, typRunsheet)
+        QueuePOD("PDA2-1", typConsignment, 0, Nothing)
+
+        Assert.True(New clsServer().ProcessTalleRelTasks())
+
+        Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount("SELECT * FROM [PDA_UpdateQueue]") = 0))
+        Assert.Equal(1, ServerTests.RowCount("SELECT * FROM [TMS_POD] WHERE [PDAUID] = 'PDA2-1' AND [SignatureImage] IS NULL AND [ConsignmentID] = " & typConsignment.ID))
+        Assert.Equal({CInt(e_TrackingStatus.Delivered), CInt(e_TrackingStatus.Delivered)}, LineStatuses(typRunsheet.ID))
         Assert.Equal(CInt(eConsignOperStatus.Delivered), clsParamVar.GetEnum(Connection, "CONSIGN_OPER_STATUS", clsConsignment.GetConsignment(typConsignment.ID, Connection, False, False).PhysicalStatusID))
     End Sub
 
