@@ -221,6 +221,24 @@ Public Class TransportJobTests
     End Sub
 
     <Fact>
+    Public Sub NotDeliveredItem_GoesBackInTransit_WithItsNextLegProposedAtTheRunsDepot()
+        StartOnNewDatabase("TransportRedeliveryTest")
+        SetUpCustomerAndCarrier()
+        Dim typRunsheet As cls_TMS_Manifest = ManifestOf(BookTwoLines(), e_ManifestType.Delivery, 1, 0)
+        Assert.True(clsTMS_Manifest.SetManifestLinesTrackingStatusTo(typRunsheet.ID, e_TrackingStatus.NotDelivered, e_TrackingStatus.Ready, e_ManifestType.Delivery, gtypConnection))
+        Dim lLineID As Long = CLng(gtypConnection.dbcConnector.GetDataSet("SELECT MIN([ID]) FROM [TMS_ManifestLine]").Tables(0).Rows(0)(0))
+
+        clsTMS_Manifest.SetNotDeliveredLineToInTransit(lLineID, New clsTrackingParams(gtypConnection), gtypConnection, False)
+
+        Assert.Equal({CInt(e_TrackingStatus.Active), CInt(e_TrackingStatus.NotDelivered), CInt(e_TrackingStatus.NotDelivered), CInt(e_TrackingStatus.NotDelivered)}, LineStatuses(typRunsheet.ID))
+        ' The line's next leg: a new planning record proposed at the run's depot, which the batch found through the INSERT's OUTPUT.
+        Assert.Equal(1, gtypConnection.dbcConnector.GetDataSet("SELECT * FROM [TMS_ConsignmentPlanning] AS P INNER JOIN [TMS_ManifestLine] AS L ON L.[NextPlanningID] = P.[ID] " &
+                                                               "WHERE L.[ID] = " & lLineID & " AND P.[LocationReferenceID] = 1 AND P.[InProposedFlag] = 1 AND P.[CNItemLineID] = L.[CNItemLineID]").Tables(0).Rows.Count)
+        Dim sMessages As String = gchlHandler.GetMessageHistory()
+        Assert.True(sMessages = "", sMessages)
+    End Sub
+
+    <Fact>
     Public Sub Manifest_IsCostedForItsCarrier()
         StartOnNewDatabase("TransportManifestCostTest")
         Dim lSubcontractorID As Long = SetUpCustomerAndCarrier()
