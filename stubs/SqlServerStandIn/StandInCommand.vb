@@ -1,7 +1,7 @@
 ' Stand-in for SQL Server and the MS Access engine on SQLite (Mono.Data.Sqlite): not a database server.
 ' A command runs a T-SQL batch: it splits it into statements (SqlRewrites), keeps DECLAREd
 ' variables, table variables (as temporary tables) and cursors, follows IF [NOT] EXISTS .. ELSE,
-' WHILE and BEGIN .. END, and hands each statement, rewritten, to SQLite. Result sets come back as DataTables through a DataTableReader. A CREATE FUNCTION or
+' WHILE and BEGIN .. END, raises RAISERROR's errors, and hands each statement, rewritten, to SQLite. Result sets come back as DataTables through a DataTableReader. A CREATE FUNCTION or
 ' CREATE PROCEDURE batch keeps its text in the database: a function is put in place of its calls,
 ' a procedure's statements run on EXEC with its arguments bound. A CREATE TABLE gets triggers
 ' that store its bit columns as SQL Server does; an INSERT without a column list gets the
@@ -221,6 +221,11 @@ Public Class StandInCommand
                 If bExecute Then RunProcedure(typState, sUnit)
             Case "RETURN"
                 If bExecute Then typState.Position = typState.Units.Count
+            Case "RAISERROR"
+                ' RAISERROR (message, severity, state, ..): from severity 11 on an error the caller gets.
+                If Not bExecute Then Exit Select
+                Dim lstArgs As List(Of String) = SqlRewrites.SplitList(Regex.Replace(sUnit, "^RAISERROR\s*\((.*)\)\s*$", "$1", RegexOptions.IgnoreCase Or RegexOptions.Singleline))
+                If lstArgs.Count > 1 AndAlso Convert.ToInt64(Evaluate(typState, lstArgs(1))) >= 11 Then Throw New StandInException(Convert.ToString(Evaluate(typState, lstArgs(0))))
             Case "PRINT", "ELSE", "END"
             Case Else
                 If Not bExecute Then Exit Select
@@ -257,6 +262,36 @@ Public Class StandInCommand
         End Using
         _conConnection.Functions(sName) = rtnCreated
     End Sub
+
+    ''' <summary>An SQLite command on the SQLite connection that commands run on, in the current transaction.</summary>
+    Private Function InnerCommand(ByVal sSQL As String) As SqliteCommand
+        Dim cmdSqlite As New SqliteCommand(sSQL, _conConnection.InnerConnection)
+        Dim trnCurrent As StandInTransaction = If(_trnTransaction, _conConnection.CurrentTransaction)
+        If trnCurrent IsNot Nothing AndAlso trnCurrent.InnerTransaction IsNot Nothing Then cmdSqlite.Transaction = trnCurrent.InnerTransaction
+        Return cmdSqlite
+    End Function
+
+    ''' <summary>
+    ''' INSERT INTO t SELECT/VALUES .. without a column list: SQL Server fills the columns after t's
+    ''' identity column, SQLite every column; the statement gets the list of t's other columns.
+    ''' </summary>
+    Private Function InsertColumnList(ByVal sUnit As String, ByVal mskSQL As SqlRewrites.MaskedSql) As String
+        Dim mtcInsert As Match = Regex.Match(sUnit, "^\s*INSERT\s+(?:INTO\s+)?(\x02\d+\x02|\[[^\]]+\]|\w+)\s*(?=SELECT\b|VALUES\b|\(\s*SELECT\b)", RegexOptions.IgnoreCase)
+        If Not mtcInsert.Success Then Return sUnit
+        Dim lstColumns As New List(Of String)
+        Dim bIdentity As Boolean = False
+        Using cmdColumns As SqliteCommand = InnerCommand("SELECT [name], [pk] = 1 AND EXISTS (SELECT 1 FROM sqlite_master WHERE [name] = @Table COLLATE NOCASE AND instr(upper([sql]), 'AUTOINCREMENT') > 0) " &
+                                                         "FROM pragma_table_info(@Table) ORDER BY [cid]")
+            cmdColumns.Parameters.Add(New SqliteParameter("@Table", SqlRewrites.PlainName(mtcInsert.Groups(1).Value, mskSQL)))
+            Using rdrColumns As SqliteDataReader = cmdColumns.ExecuteReader()
+                Do While rdrColumns.Read()
+                    If Convert.ToInt64(rdrColumns.GetValue(1)) = 1 Then bIdentity = True Else lstColumns.Add(SqlRewrites.NameMark(mskSQL, rdrColumns.GetString(0)))
+                Loop
+            End Using
+        End Using
+        If Not bIdentity Then Return sUnit
+        Return sUnit.Substring(0, mtcInsert.Length) & " (" & String.Join(", ", lstColumns) & ") " & sUnit.Substring(mtcInsert.Length)
+    End Function
 
     ''' <summary>
     ''' EXEC name [@parameter =] value [OUTPUT], ..: runs the procedure's statements with its
@@ -378,36 +413,6 @@ Public Class StandInCommand
 
         If dtResult IsNot Nothing Then KeepBitColumns(dtResult, sUnit, typState.Masked)
         Return dtResult
-    End Function
-
-    ''' <summary>An SQLite command on the SQLite connection that commands run on, in the current transaction.</summary>
-    Private Function InnerCommand(ByVal sSQL As String) As SqliteCommand
-        Dim cmdSqlite As New SqliteCommand(sSQL, _conConnection.InnerConnection)
-        Dim trnCurrent As StandInTransaction = If(_trnTransaction, _conConnection.CurrentTransaction)
-        If trnCurrent IsNot Nothing AndAlso trnCurrent.InnerTransaction IsNot Nothing Then cmdSqlite.Transaction = trnCurrent.InnerTransaction
-        Return cmdSqlite
-    End Function
-
-    ''' <summary>
-    ''' INSERT INTO t SELECT/VALUES .. without a column list: SQL Server fills the columns after t's
-    ''' identity column, SQLite every column; the statement gets the list of t's other columns.
-    ''' </summary>
-    Private Function InsertColumnList(ByVal sUnit As String, ByVal mskSQL As SqlRewrites.MaskedSql) As String
-        Dim mtcInsert As Match = Regex.Match(sUnit, "^\s*INSERT\s+(?:INTO\s+)?(\x02\d+\x02|\[[^\]]+\]|\w+)\s*(?=SELECT\b|VALUES\b|\(\s*SELECT\b)", RegexOptions.IgnoreCase)
-        If Not mtcInsert.Success Then Return sUnit
-        Dim lstColumns As New List(Of String)
-        Dim bIdentity As Boolean = False
-        Using cmdColumns As SqliteCommand = InnerCommand("SELECT [name], [pk] = 1 AND EXISTS (SELECT 1 FROM sqlite_master WHERE [name] = @Table COLLATE NOCASE AND instr(upper([sql]), 'AUTOINCREMENT') > 0) " &
-                                                         "FROM pragma_table_info(@Table) ORDER BY [cid]")
-            cmdColumns.Parameters.Add(New SqliteParameter("@Table", SqlRewrites.PlainName(mtcInsert.Groups(1).Value, mskSQL)))
-            Using rdrColumns As SqliteDataReader = cmdColumns.ExecuteReader()
-                Do While rdrColumns.Read()
-                    If Convert.ToInt64(rdrColumns.GetValue(1)) = 1 Then bIdentity = True Else lstColumns.Add(SqlRewrites.NameMark(mskSQL, rdrColumns.GetString(0)))
-                Loop
-            End Using
-        End Using
-        If Not bIdentity Then Return sUnit
-        Return sUnit.Substring(0, mtcInsert.Length) & " (" & String.Join(", ", lstColumns) & ") " & sUnit.Substring(mtcInsert.Length)
     End Function
 
     ''' <summary>

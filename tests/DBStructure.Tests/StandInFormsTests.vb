@@ -21,6 +21,8 @@ Public Class StandInFormsTests
         Assert.True(New IniFile.Processor(New CentralHandlerLibrary.Handler("Test", True, 0, False, "", "")).WriteIniFile(typServerInfo))
         Assert.True(Mod_Start.Initialise())
         gchlHandler.SuppressMessages = True
+        ' A new database, as a program started on it: no list rows kept from another.
+        DBStructure.clsParamVar.Reset(gtypConnection)
     End Sub
 
     Private Shared Function Insert(ByVal sSQL As String, ByVal htValues As Hashtable) As Long
@@ -265,6 +267,170 @@ Public Class StandInFormsTests
         Assert.Equal({"10 10 0 0"}, fnRows("SELECT [QtyOrdered], [SOHQtyOrdered], [QtyReceived], [SOHQtyReceived] FROM [StockOrderLine]"))
         Assert.Equal({"10 0 B1 " & lBinID}, fnRows("SELECT [QtyOrdered], [QtyReceived], [SerialBatch], [BinLocationID] FROM [StockOrderBatchDetail] WHERE [StockOrderLineID] = (SELECT [ID] FROM [StockOrderLine])"))
         Assert.Equal({"10"}, fnRows("SELECT [OnOrderQty] FROM [WMS_ProdWH]"))
+    End Sub
+
+    <Fact>
+    Public Sub SMSSentForAManifestLine_MarksThatLineSent()
+        Dim sParam As String = "INSERT INTO [Param] ([Param], [Code], [NumField1]) VALUES (@Param, @Code, @Value)"
+        Dim lManifestType As Long = Insert(sParam, New Hashtable From {{"@Param", "EXPORT_MAILING_TYPE"}, {"@Code", "MANIFEST"}, {"@Value", CInt(EnumEmailAndExportType.Manifest)}})
+        Insert(sParam, New Hashtable From {{"@Param", "MANIFEST_SMS_STATUS"}, {"@Code", "FAILED"}, {"@Value", 0}})
+        Dim lSentID As Long = Insert(sParam, New Hashtable From {{"@Param", "MANIFEST_SMS_STATUS"}, {"@Code", "SENT"}, {"@Value", 1}})
+        Dim lManifestID As Long = Insert("INSERT INTO [TMS_Manifest] ([StatusID]) VALUES (0)", Nothing)
+        Dim lLineIDs As Long() = {1, 2}.Select(Function(i) Insert("INSERT INTO [TMS_ManifestLine] ([ManifestID]) VALUES (@ManifestID)", New Hashtable From {{"@ManifestID", lManifestID}})).ToArray
+        Dim lLogID As Long = Insert("INSERT INTO [SMSLog] ([DocumentTypeID], [DocumentID], [DocumentID_2]) VALUES (@Type, @ManifestID, @LineID)",
+                                    New Hashtable From {{"@Type", lManifestType}, {"@ManifestID", lManifestID}, {"@LineID", lLineIDs(1)}})
+
+        Call New DBStructure.clsSendSMS_MessageMedia().PostProcess(True, lLogID, Nothing, "", gtypConnection)
+        Assert.Equal({0L, lSentID}, gtypConnection.dbcConnector.GetDataSet("SELECT [SMSStatusID] FROM [TMS_ManifestLine] ORDER BY [ID]").Tables(0).Rows.Cast(Of DataRow).Select(Function(r) CLng(r(0))))
+    End Sub
+
+    <Fact>
+    Public Sub BulkPickSlip_PickedOnAHandheld_ShipsEachOrderItsShare_FromTheBinTheStockWasMovedTo()
+        Assert.True(gsecSecurity.Login("admin", "admin", False))
+        ' Ten in bin A-01; two orders of the same product, three and five, on one slip being picked.
+        Dim lPrincipalID As Long = Insert("INSERT INTO [WMS_Principal] ([CustomerID]) VALUES (0)", Nothing)
+        Dim lWarehouseID As Long = Insert("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES ('WH1', 'WH1')", Nothing)
+        Dim lBins As Long() = {"A-01", "B-01"}.Select(Function(sBin) Insert("INSERT INTO [WMS_BinLocation] ([Code], [Description], [WarehouseID]) VALUES (@Code, @Code, @WarehouseID)",
+                                                                              New Hashtable From {{"@Code", sBin}, {"@WarehouseID", lWarehouseID}})).ToArray
+        Dim lProductID As Long = Insert("INSERT INTO [Product] ([Code], [ShortDescription], [LongDescription]) VALUES ('BOLT', 'BOLT', 'BOLT')", Nothing)
+        Assert.True(DBStructure.clsProductWarehouse.InsertWMS_ProdWH(gtypConnection, New cls_WMS_ProdWH With {.ProductID = lProductID, .WarehouseID = lWarehouseID, .PrincipalID = lPrincipalID, .Active = YesNoType.Yes}))
+        Assert.True(DBStructure.clsStockAdjustment.SaveStockAdjustment({New cls_WMS_StockTransaction With {
+            .PrincipalID = lPrincipalID, .WarehouseID = lWarehouseID, .ProductID = lProductID, .BinLocationID = lBins(0), .Qty = 10, .TransactionQty = 10,
+            .TransactionType = StockTransType.STOCKADJUST, .TransactionDate = Now, .DocumentDate = Today, .UserID = gchlHandler.UserID, .Reference = "Count"}}, gtypConnection))
+        Dim lPicking As Long = DBStructure.clsParamVar.GetID(gtypConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.Picking)
+        Dim lSlipID As Long = Insert("INSERT INTO [CustomerOrderBulkSlip] ([SlipNumber], [StatusID], [AssignedToID], [PrincipalID], [WarehouseID]) VALUES ('S1', @Status, @UserID, @PrincipalID, @WarehouseID)",
+                                     New Hashtable From {{"@Status", lPicking}, {"@UserID", gchlHandler.UserID}, {"@PrincipalID", lPrincipalID}, {"@WarehouseID", lWarehouseID}})
+        For Each dQty As Double In {3, 5}
+            Dim typOrder As New cls_CustomerOrder With {.OrderNo = "CO" & dQty, .PrincipalID = lPrincipalID, .WarehouseID = lWarehouseID, .OrderDate = Today, .DeliveryDate = Today,
+                .DateEntered = Now, .LastUpdated = Now, .DeliveryRequired = YesNoType.No, .OperationalStatusID = lPicking}
+            typOrder.CustomerOrderLines.Add(New cls_CustomerOrderLine With {.LineNumber = "1", .ProductID = lProductID, .QtyOrdered = dQty, .SOHQuantity = dQty})
+            With gtypConnection.dbcConnector
+                Assert.True(.BeginTransaction())
+                Assert.True(.ExecTransaction(DBStructure.clsCustomerOrder.GetSQL_Insert_CustomerOrder(typOrder, gtypConnection)))
+                typOrder.ID = .Identity
+                Assert.True(DBStructure.clsCustomerOrder.UpdateCustomerOrder(typOrder, False, False, gtypConnection, Nothing, True))
+                Assert.True(.CommitTransaction())
+            End With
+            Insert("UPDATE [CustomerOrder] SET [BulkPickSlipID] = @SlipID WHERE [ID] = @ID", New Hashtable From {{"@SlipID", lSlipID}, {"@ID", typOrder.ID}})
+        Next
+
+        ' The handheld picked all eight into bin B-01, taking them from A-01.
+        Dim htValues As New Hashtable From {{"@SlipID", lSlipID}, {"@ProductID", lProductID}, {"@PickBin", lBins(1)}, {"@StockBin", lBins(0)}, {"@UserID", gchlHandler.UserID},
+                                            {"@Type", CInt(eServerQueueReferenceType.CustomerOrderBulkPick)}, {"@Action", CInt(eServerQueueAction.CustomerOrderBulkPick)}}
+        Insert("INSERT INTO [ServerCustomerOrderBulkPick] ([BulkPickSlipID], [Notes], [DispatchBinID], [ShortPickFlag]) VALUES (@SlipID, '', 0, 0)", htValues)
+        Insert("INSERT INTO [ServerCustomerOrderBulkPickBatches] ([BulkPickSlipID], [ProductID], [ProductUOMID], [SerialBatch], [GradeID], [BinLocationID], [StockBinLocationID], [PackageID], " &
+               "[QtyPicked], [QtyShipped], [PickedFlag], [CrossDockFlag], [CNItemLineID], [DestinationID]) VALUES (@SlipID, @ProductID, 0, '', 0, @PickBin, @StockBin, 0, 8, 8, 1, 0, 0, 0)", htValues)
+        Insert("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [UserID]) VALUES (@Type, @SlipID, @Action, GETDATE(), @UserID)", htValues)
+        DBStructure.clsServerQueue.ProcessQueue(gtypConnection, Nothing, True)
+
+        Dim fnRows As Func(Of String, String()) = Function(sSQL) gtypConnection.dbcConnector.GetDataSet(sSQL).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(o) If(TypeOf o Is String, o, CDec(o))))).ToArray
+        Assert.Equal(New String() {}, fnRows("SELECT [LastError] FROM [ServerQueue]"))
+        Assert.Equal({"3 3", "5 5"}, fnRows("SELECT [QtyOrdered], [QtyShipped] FROM [CustomerOrderLine] ORDER BY [ID]"))
+        Assert.Equal({lBins(0) & " 2 0", lBins(1) & " 8 8"}, fnRows("SELECT [BinLocationID], [SOHQty], [ReservedQty] FROM [WMS_ProdWHBatchBin] ORDER BY [BinLocationID]"))
+        Assert.Equal({"8"}, fnRows("SELECT [CommittedQty] FROM [WMS_ProdWHBatch]"))
+        Assert.Equal({DBStructure.clsParamVar.GetID(gtypConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.Picked) & " 1"}, fnRows("SELECT DISTINCT [OperationalStatusID], [WasPicked] FROM [CustomerOrder]"))
+    End Sub
+
+    <Fact>
+    Public Sub PurchaseOrderReceivedOnAHandheld_IsMadeWithItsReceivedLine()
+        Assert.True(gsecSecurity.Login("admin", "admin", False))
+        Dim lPrincipalID As Long = Insert("INSERT INTO [WMS_Principal] ([CustomerID]) VALUES (0)", Nothing)
+        Dim lWarehouseID As Long = Insert("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES ('WH1', 'WH1')", Nothing)
+        Dim lBinID As Long = Insert("INSERT INTO [WMS_BinLocation] ([Code], [Description], [WarehouseID]) VALUES ('R-01', 'R-01', @WarehouseID)", New Hashtable From {{"@WarehouseID", lWarehouseID}})
+        Dim lProductID As Long = Insert("INSERT INTO [Product] ([Code], [ShortDescription], [LongDescription]) VALUES ('NUT', 'NUT', 'NUT')", Nothing)
+        Assert.True(DBStructure.clsProductWarehouse.InsertWMS_ProdWH(gtypConnection, New cls_WMS_ProdWH With {.ProductID = lProductID, .WarehouseID = lWarehouseID, .PrincipalID = lPrincipalID, .Active = YesNoType.Yes}))
+
+        ' Six of a batch received on a handheld into bin R-01, with no order before it (its own number 7001).
+        Dim htValues As New Hashtable From {{"@PrincipalID", lPrincipalID}, {"@WarehouseID", lWarehouseID}, {"@ProductID", lProductID}, {"@BinID", lBinID}, {"@UserID", gchlHandler.UserID},
+                                            {"@Received", DBStructure.clsParamVar.GetID(gtypConnection, "PURCHASE_ORDER_STATUS", 2)}, {"@Today", Today},
+                                            {"@Type", CInt(eServerQueueReferenceType.PurchaseOrder)}, {"@Action", CInt(eServerQueueAction.Update)}}
+        Insert("INSERT INTO [ServerPurchaseOrder] ([PurchaseOrderID], [OrderNo], [BackOrderNo], [OrderDate], [DateWanted], [AllowBackOrderFlag], [PrincipalID], [WarehouseID], [SupplierID], " &
+               "[Reference], [DeliveryDocketNo], [StatusID], [ReceiptDate], [UserID]) VALUES (7001, 'P7001', '', @Today, @Today, 0, @PrincipalID, @WarehouseID, 0, 'Came in', 'DD7', @Received, @Today, @UserID)", htValues)
+        Insert("INSERT INTO [ServerPurchaseOrderBinLine] ([PurchaseOrderID], [PurchaseOrderLineID], [ProductID], [SerialBatch], [QtyReceived], [UOMID], [GradeID], [BinLocationID]) " &
+               "VALUES (7001, 0, @ProductID, 'L1', 6, 0, 0, @BinID)", htValues)
+        Insert("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [UserID]) VALUES (@Type, 7001, @Action, GETDATE(), @UserID)", htValues)
+        DBStructure.clsServerQueue.ProcessQueue(gtypConnection, Nothing, True)
+
+        Dim fnRows As Func(Of String, String()) = Function(sSQL) gtypConnection.dbcConnector.GetDataSet(sSQL).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(o) If(TypeOf o Is String, o, CDec(o))))).ToArray
+        Assert.Equal(New String() {}, fnRows("SELECT [LastError] FROM [ServerQueue]"))
+        Assert.Equal({htValues("@Received") & " Came in DD7"}, fnRows("SELECT [StatusID], [Reference], [DeliveryDocketNo] FROM [PurchaseOrder]"))
+        Assert.Equal({"6 6"}, fnRows("SELECT [QtyOrdered], [QtyReceived] FROM [PurchaseOrderLine]"))
+        Assert.Equal({"6 L1 " & lBinID}, fnRows("SELECT [QtyReceived], [SerialBatch], [BinLocationID] FROM [PurchaseOrderBatchDetail]"))
+    End Sub
+
+    <Fact>
+    Public Sub SyncedPurchaseOrderLines_PutTheirWarehousesOnOrderRight()
+        ' An entered order wanting six more of the product, a cancelled one wanting seven; the warehouse says ninety-nine on order.
+        Dim lWarehouseID As Long = Insert("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES ('WH1', 'WH1')", Nothing)
+        Insert("INSERT INTO [WMS_ProdWH] ([ProductID], [WarehouseID], [PrincipalID], [OnOrderQty]) VALUES (3, @WarehouseID, 1, 99)", New Hashtable From {{"@WarehouseID", lWarehouseID}})
+        Dim gLine As Guid = Guid.NewGuid()
+        For Each oRow As Object() In {New Object() {ePurchaseOrderStatus.Entered, 8, 2, gLine.ToString}, New Object() {ePurchaseOrderStatus.Cancelled, 7, 0, Guid.NewGuid().ToString}}
+            Dim lOrderID As Long = Insert("INSERT INTO [PurchaseOrder] ([WarehouseID], [StatusID]) VALUES (@WarehouseID, @Status)",
+                                          New Hashtable From {{"@WarehouseID", lWarehouseID}, {"@Status", DBStructure.clsParamVar.GetID(gtypConnection, "PURCHASE_ORDER_STATUS", CInt(oRow(0)))}})
+            Insert("INSERT INTO [PurchaseOrderLine] ([PurchaseOrderID], [ProductID], [SOHQtyOrdered], [SOHQtyReceived], [GUID]) VALUES (@OrderID, 3, @Ordered, @Received, @GUID)",
+                   New Hashtable From {{"@OrderID", lOrderID}, {"@Ordered", oRow(1)}, {"@Received", oRow(2)}, {"@GUID", oRow(3)}})
+        Next
+        Assert.True(DBStructure.clsSyncConfig.PostProcessPurchaseOrderLines(gtypConnection, Nothing, New List(Of cls_Sync.SyncResult) From {New cls_Sync.SyncResult With {.GUID = gLine}}))
+        Assert.Equal(6D, CDec(gtypConnection.dbcConnector.GetDataSet("SELECT [OnOrderQty] FROM [WMS_ProdWH]").Tables(0).Rows(0)(0)))
+    End Sub
+
+    <Fact>
+    Public Sub SalesOrderBulkPickSlip_PickedOnAHandheld_ShipsEachOrderItsShare_AndReservesInsteadOfCommitting()
+        Assert.True(gsecSecurity.Login("admin", "admin", False))
+        ' Ten in bin A-01; two sales orders of the same product, three and five, committed, on one slip whose pick job is out.
+        Dim lPrincipalID As Long = Insert("INSERT INTO [WMS_Principal] ([CustomerID]) VALUES (0)", Nothing)
+        Dim lWarehouseID As Long = Insert("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES ('WH1', 'WH1')", Nothing)
+        Dim lBinID As Long = Insert("INSERT INTO [WMS_BinLocation] ([Code], [Description], [WarehouseID]) VALUES ('A-01', 'A-01', @WarehouseID)", New Hashtable From {{"@WarehouseID", lWarehouseID}})
+        Dim lProductID As Long = Insert("INSERT INTO [Product] ([Code], [ShortDescription], [LongDescription]) VALUES ('BOLT', 'BOLT', 'BOLT')", Nothing)
+        Assert.True(DBStructure.clsProductWarehouse.InsertWMS_ProdWH(gtypConnection, New cls_WMS_ProdWH With {.ProductID = lProductID, .WarehouseID = lWarehouseID, .PrincipalID = lPrincipalID, .Active = YesNoType.Yes}))
+        Assert.True(DBStructure.clsStockAdjustment.SaveStockAdjustment({New cls_WMS_StockTransaction With {
+            .PrincipalID = lPrincipalID, .WarehouseID = lWarehouseID, .ProductID = lProductID, .BinLocationID = lBinID, .Qty = 10, .TransactionQty = 10,
+            .TransactionType = StockTransType.STOCKADJUST, .TransactionDate = Now, .DocumentDate = Today, .UserID = gchlHandler.UserID, .Reference = "Count"}}, gtypConnection))
+        Dim lPickJob As Long = DBStructure.clsParamVar.GetID(gtypConnection, "SALES_ORDER_PHYSICAL_STATUS", eSalesOrdPhysicalStatus.PickJobGenerated)
+        Dim lSlipID As Long = Insert("INSERT INTO [SalesOrderBulkSlip] ([SlipNumber], [StatusID], [AssignedToID], [WarehouseID]) VALUES ('S1', @Status, @UserID, @WarehouseID)",
+                                     New Hashtable From {{"@Status", lPickJob}, {"@UserID", gchlHandler.UserID}, {"@WarehouseID", lWarehouseID}})
+        For Each dQty As Double In {3, 5}
+            Dim lOrderID As Long = Insert("INSERT INTO [SalesOrder] ([OrderNo], [OperationalStatusID], [BulkPickSlipID]) VALUES ('SO1', @Status, @SlipID)", New Hashtable From {{"@Status", lPickJob}, {"@SlipID", lSlipID}})
+            Insert("INSERT INTO [SalesOrderLine] ([SalesOrderID], [ProductID], [WarehouseID], [QtyOrdered], [SOHQtyOrdered]) VALUES (@OrderID, @ProductID, @WarehouseID, @Qty, @Qty)",
+                   New Hashtable From {{"@OrderID", lOrderID}, {"@ProductID", lProductID}, {"@WarehouseID", lWarehouseID}, {"@Qty", dQty}})
+            Assert.True(DBStructure.clsSalesOrderLine.ReApplyCommittments(lOrderID, lPickJob, gtypConnection))
+        Next
+        Dim fnRows As Func(Of String, String()) = Function(sSQL) gtypConnection.dbcConnector.GetDataSet(sSQL).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(o) If(TypeOf o Is String, o, CDec(o))))).ToArray
+        Assert.Equal({"8"}, fnRows("SELECT [CommittedQty] FROM [WMS_ProdWH]"))
+
+        ' The handheld picked all eight from A-01, and the server's queue applies the pick.
+        Dim htValues As New Hashtable From {{"@SlipID", lSlipID}, {"@ProductID", lProductID}, {"@BinID", lBinID}, {"@UserID", gchlHandler.UserID},
+                                            {"@Type", CInt(eServerQueueReferenceType.SalesOrderBulkSlip)}, {"@Action", CInt(eServerQueueAction.Update)}}
+        Insert("INSERT INTO [ServerSalesOrderBulkPick] ([BulkPickSlipID], [Notes], [DispatchBinID], [ShortPickFlag]) VALUES (@SlipID, '', 0, 0)", htValues)
+        Insert("INSERT INTO [ServerSalesOrderBulkPickBatches] ([BulkPickSlipID], [ProductID], [SerialBatch], [GradeID], [QtyShipped], [QtyPicked], [PickedFlag], [ProductUOMID], [PackageID], [BinLocationID]) " &
+               "VALUES (@SlipID, @ProductID, '', 0, 8, 8, 1, 0, 0, @BinID)", htValues)
+        Insert("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [UserID]) VALUES (@Type, @SlipID, @Action, GETDATE(), @UserID)", htValues)
+        DBStructure.clsServerQueue.ProcessQueue(gtypConnection, Nothing, True)
+
+        Assert.Equal(New String() {}, fnRows("SELECT [LastError] FROM [ServerQueue]"))
+        Assert.Equal({"3 3", "5 5"}, fnRows("SELECT [QtyOrdered], [QtyShipped] FROM [SalesOrderLine] ORDER BY [ID]"))
+        Assert.Equal({"10 8"}, fnRows("SELECT [SOHQty], [ReservedQty] FROM [WMS_ProdWHBatchBin]"))
+        Assert.Equal({"0"}, fnRows("SELECT [CommittedQty] FROM [WMS_ProdWH]"))
+        Dim lPicked As Long = DBStructure.clsParamVar.GetID(gtypConnection, "SALES_ORDER_PHYSICAL_STATUS", eSalesOrdPhysicalStatus.Picked)
+        Assert.Equal({CStr(lPicked)}, fnRows("SELECT [OperationalStatusID] FROM [SalesOrder] UNION SELECT [StatusID] FROM [SalesOrderBulkSlip]"))
+    End Sub
+
+    <Fact>
+    Public Sub ServiceChargeWhoseLinesMissItsTotal_IsRefusedByTheDatabase_OneThatAddsUpIsNot()
+        ' Lines of 40 and 60 under a charge of 100.50; the same lines under a charge of 100.
+        Dim fnCharge As Func(Of Decimal, Long) = Function(decSubTotal)
+                                                     Dim lChargeID As Long = Insert("INSERT INTO [WMS_ServiceCharge] ([ServiceChargeNo], [SubTotal]) VALUES ('SC1', @SubTotal)", New Hashtable From {{"@SubTotal", decSubTotal}})
+                                                     For Each dTotal As Double In {40, 60}
+                                                         Insert("INSERT INTO [WMS_ServiceChargeLine] ([ServiceChargeID], [LineTotal]) VALUES (@ChargeID, @Total)", New Hashtable From {{"@ChargeID", lChargeID}, {"@Total", dTotal}})
+                                                     Next
+                                                     Return lChargeID
+                                                 End Function
+        For Each oCase As Object() In {New Object() {100.5D, False}, New Object() {100D, True}}
+            Dim lChargeID As Long = fnCharge(CDec(oCase(0)))
+            Assert.True(gtypConnection.dbcConnector.BeginTransaction())
+            Assert.Equal(CBool(oCase(1)), DBStructure.clsPreInvoice_ServiceCharge.AddToConsolidatedPreInvoice(lChargeID, 1, gtypConnection))
+            gtypConnection.dbcConnector.RollbackTransaction()
+        Next
     End Sub
 
     <Fact>
