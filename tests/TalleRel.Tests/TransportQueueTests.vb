@@ -382,4 +382,44 @@ Public Class TransportQueueTests
             Assert.Equal(1, ServerTests.RowCount("SELECT * FROM [TaskSchedule] WHERE [DateLastRun] IS NOT NULL AND [DateLastRunCompleted] IS NOT NULL AND [ID] = " & lScheduleID))
         End With
     End Sub
+
+    <Fact(Skip:="Waits for the sales order lines to load (warehouse): clsSalesOrderLine_Template.vb:492-493 name [SalesorderLine_Template], which the template's case-sensitive Replace misses; the schema's SalesOrderLine lacks PromoDiscValue; Populate_SalesOrder reads a GUID from an empty text")>
+    Public Sub ServerQueue_RepricesASalesOrderShortPickedOnItsBulkSlip()
+        ' Ten in bin A-01; a sales order of five at 2.00 each (not yet priced) on a slip whose pick job is out.
+        With Connection.dbcConnector
+            Assert.True(.ExecSQL("INSERT INTO [WMS_Principal] ([CustomerID]) VALUES (0)"))
+            Dim lPrincipalID As Long = .Identity
+            Assert.True(.ExecSQL("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES ('QWH', 'QWH')"))
+            Dim lWarehouseID As Long = .Identity
+            Assert.True(.ExecSQL("INSERT INTO [WMS_BinLocation] ([Code], [Description], [WarehouseID]) VALUES ('A-01', 'A-01', @Warehouse)", New Hashtable From {{"@Warehouse", lWarehouseID}}))
+            Dim lBinID As Long = .Identity
+            Assert.True(.ExecSQL("INSERT INTO [Product] ([Code], [ShortDescription], [LongDescription]) VALUES ('QBOLT', 'QBOLT', 'QBOLT')"))
+            Dim lProductID As Long = .Identity
+            Assert.True(clsProductWarehouse.InsertWMS_ProdWH(Connection, New cls_WMS_ProdWH With {.ProductID = lProductID, .WarehouseID = lWarehouseID, .PrincipalID = lPrincipalID, .Active = YesNoType.Yes}))
+            Assert.True(clsStockAdjustment.SaveStockAdjustment({New cls_WMS_StockTransaction With {
+                .PrincipalID = lPrincipalID, .WarehouseID = lWarehouseID, .ProductID = lProductID, .BinLocationID = lBinID, .Qty = 10, .TransactionQty = 10,
+                .TransactionType = StockTransType.STOCKADJUST, .TransactionDate = Now, .DocumentDate = Today, .UserID = 1, .Reference = "Count"}}, Connection))
+            Dim lPickJob As Long = clsParamVar.GetID(Connection, "SALES_ORDER_PHYSICAL_STATUS", eSalesOrdPhysicalStatus.PickJobGenerated)
+            Dim htValues As New Hashtable From {{"@Status", lPickJob}, {"@Warehouse", lWarehouseID}, {"@Product", lProductID}, {"@Bin", lBinID},
+                                                {"@Type", CInt(eServerQueueReferenceType.SalesOrderBulkSlip)}, {"@Action", CInt(eServerQueueAction.Update)}}
+            Assert.True(.ExecSQL("INSERT INTO [SalesOrderBulkSlip] ([SlipNumber], [StatusID], [AssignedToID], [WarehouseID]) VALUES ('QS1', @Status, 1, @Warehouse)", htValues))
+            htValues("@Slip") = .Identity
+            Assert.True(.ExecSQL("INSERT INTO [SalesOrder] ([OrderNo], [OperationalStatusID], [BulkPickSlipID]) VALUES ('QSO1', @Status, @Slip)", htValues))
+            Dim lOrderID As Long = .Identity
+            htValues("@Order") = lOrderID
+            Assert.True(.ExecSQL("INSERT INTO [SalesOrderLine] ([SalesOrderID], [ProductID], [WarehouseID], [QtyOrdered], [SOHQtyOrdered], [UnitPrice]) VALUES (@Order, @Product, @Warehouse, 5, 5, 2)", htValues))
+            Assert.True(clsSalesOrderLine.ReApplyCommittments(lOrderID, lPickJob, Connection))
+
+            ' The handheld picked three of the five, short, and the server's queue applies the pick, then prices the order again.
+            Assert.True(.ExecSQL("INSERT INTO [ServerSalesOrderBulkPick] ([BulkPickSlipID], [Notes], [DispatchBinID], [ShortPickFlag]) VALUES (@Slip, '', 0, 1)", htValues))
+            Assert.True(.ExecSQL("INSERT INTO [ServerSalesOrderBulkPickBatches] ([BulkPickSlipID], [ProductID], [SerialBatch], [GradeID], [QtyShipped], [QtyPicked], [PickedFlag], [ProductUOMID], [PackageID], [BinLocationID]) " &
+                                 "VALUES (@Slip, @Product, '', 0, 3, 3, 1, 0, 0, @Bin)", htValues))
+            Assert.True(.ExecSQL("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [UserID]) VALUES (@Type, @Slip, @Action, GETDATE(), 1)", htValues))
+
+            Assert.True(New clsServer().ProcessTalleRelTasks())
+
+            Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount("SELECT * FROM [ServerQueue]") = 0))
+            Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount("SELECT * FROM [SalesOrderLine] WHERE [QtyShipped] = 3 AND [LineExtension] = 10 AND [SalesOrderID] = " & lOrderID) = 1))
+        End With
+    End Sub
 End Class
