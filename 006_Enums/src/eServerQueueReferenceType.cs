@@ -20,6 +20,7 @@ public enum eServerQueueReferenceType
 	// Names the callers use for the members above.
 	SalesOrderBulkSlip = SalesOrderBulkPickSlip, StockMovement = StockMovementJob,
 	ConsignmentID = Consignment,
-	// Members the callers use that the list above did not hold.
-	Receipt = 11
+	// A stock order's receipt: the queue's processing takes it where the stock order stands, and
+	// its repricing reprices the stock order.
+	Receipt = StockOrder
 }

@@ -13,7 +13,10 @@ public enum e_ManifestStatus
     ManifestInTransit = InTransit, ManifestCompleted = Completed, ManifestCancelled = Cancelled,
     ManifestPlanned = Proposed, AtDestination = Arrived, NEW_MANIFEST = Proposed,
     Created = Proposed, Closed = Completed,
+    // A manifest in transit (Unclosed) is loaded off when it arrives (Loaded), as the queue's
+    // arrive request sets it.
+    Unclosed = InTransit, Loaded = Arrived,
     // Members the callers use that the list above did not hold.
-    Loaded = 5, Open = 6, Unclosed = 7, LoadPlan = 8, LIVE = 9, Outbound = 10,
+    Open = 6, LoadPlan = 8, LIVE = 9, Outbound = 10,
     Active = 11, Removed = 12
 }
