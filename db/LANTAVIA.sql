@@ -3166,7 +3166,7 @@ GO
 -- pricing codes below), the maximum value types of a price (enumMaximumValueType in NumField1;
 -- TextField1 the text the listing shows at the maximum), the pricing types that title the pricing
 -- listing (enumPricingType in Code), one priority per pricing method (EnumPricingMethodPriority
--- in EnumID) and the pricing preferences users may set (group PRICING, both No).
+-- in EnumID), the default tax and the pricing preferences users may set (group PRICING, both No).
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '2', 'Creditor', 2, 'Creditor')
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '3', 'Charge zone', 3, 'Charge zone')
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '4', 'From depot', 4, 'From depot')
@@ -3252,6 +3252,10 @@ INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID]
 INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID], [LastUpdated]) VALUES ('PROMOTION_PRICE', 'Promotion price', 17, 16, GETDATE())
 INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID], [LastUpdated]) VALUES ('SALES_ORDER_LINE', 'Sales order line price', 18, 17, GETDATE())
 INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID], [LastUpdated]) VALUES ('MANUAL_DISCOUNT', 'Manual discount', 19, 18, GETDATE())
+-- The default tax that prices including tax are worked out with (clsTax: the BAS_DEFAULT_TAX row
+-- of code BAS_GST, FlagField1 1, names the TAX row in NumField1; NumField1 of that is its rate).
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TAX', 'GST', 'Goods and services tax', 10)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [FlagField1]) SELECT 'BAS_DEFAULT_TAX', 'BAS_GST', 'Default tax', [ID], 1 FROM [Param] WHERE [Param] = 'TAX' AND [Code] = 'GST'
 INSERT INTO [Param] ([Param], [Code], [Description]) VALUES ('CLIENT_PREFERENCES_GROUPNAME', 'PRICING', 'Pricing')
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField1], [FlagField1], [FlagField2], [FlagField3], [LastUpdated])
     SELECT 'CLIENT_PREFERENCES_FIELDS', 'SHOW_PRICING_COMMENTS', 'Show the comments of a price', [ID], 'YESNO', 1, 1, 1, GETDATE() FROM [Param] WHERE [Param] = 'CLIENT_PREFERENCES_GROUPNAME' AND [Code] = 'PRICING'
