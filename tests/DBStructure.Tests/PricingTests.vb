@@ -308,7 +308,7 @@ Public Class PricingTests
                                                                           frm.GroupNameID = lGroupID
                                                                           frm.GroupName = "PRICING"
                                                                       End Sub
-        Dim lYesID As Long = clsYesNo(YesNoType.Yes)
+        Dim lYesID As Long = YesNoID(YesNoType.Yes)
         Dim frmPrefs As DBStructure.frmClientPreferences = Open("mnuclientpreferences", actGroup)
         Assert.Equal("No", Box(frmPrefs, "txtDefault_SHOW_PRICING_COMMENTS").Text)
         Box(frmPrefs, "txtDefault_SHOW_PRICING_COMMENTS").PopulateDetails(lYesID)
@@ -329,7 +329,7 @@ Public Class PricingTests
         Assert.Contains("SHOW_PRICING_COMMENTS|PRICING|Show the comments of a price|Yes|Yes", Shown(frmValues, "dgListing"))
     End Sub
 
-    Private Shared Function clsYesNo(ByVal eValue As YesNoType) As Long
+    Private Shared Function YesNoID(ByVal eValue As YesNoType) As Long
         Return CLng(Rows("SELECT [ID] FROM [Param] WHERE [Param] = 'YESNO' AND [NumField1] = " & CInt(eValue))(0)(0))
     End Function
 
