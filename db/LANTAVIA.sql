@@ -8190,6 +8190,60 @@ CREATE TABLE [ServerLabelVerification] (
 )
 GO
 
+-- Warehouse: the number series and grid queries that 004's warehouse classes read.
+-- Number series (clsCommonFunctions.GenerateNumber): NumField1 the length, NumField2 the first
+-- number, TextField1/TextField2 the table and column, TextField3 the prefix.
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3], [TextField4]) VALUES ('AUTO_NUMBER', 'STOCK_PUTAWAY', 'Put-away number', 6, 1, 'WMS_PutAway', 'PutAwayNo', 'PA', '')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3], [TextField4]) VALUES ('AUTO_NUMBER', 'CUSTOMER_ORDER', 'Customer order number', 8, 1, 'CustomerOrder', 'OrderNo', 'CO', '')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3], [TextField4]) VALUES ('AUTO_NUMBER', 'CUSTOMER_ORDER_BULK_SLIP', 'Customer order bulk pick slip', 6, 1, 'CustomerOrderBulkSlip', 'SlipNumber', 'BP', '')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3], [TextField4]) VALUES ('AUTO_NUMBER', 'STOCK_MOVEMENT', 'Stock movement number', 8, 1, 'StockMovement', 'StockMovementNo', 'SM', '')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3], [TextField4]) VALUES ('AUTO_NUMBER', 'PRODUCT', 'Product code', 6, 1, 'Product', 'Code', '', '')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3], [TextField4]) VALUES ('AUTO_NUMBER', 'PRODUCT_STYLE', 'Product style code', 6, 1, 'ProductStyle', 'Code', '', '')
+-- Put-away (clsPutAway, clsPutAwayLine, clsPutAwayBatchBin). grdStockPutAwayGet: the free stock
+-- of the put-away's bin, one row a batch; %JoinStockLevels% adds WHEN branches for a job's,
+-- batch card's or order's quantity, %InnerJoins% the joins that limit the stock to them,
+-- %Generate_Where% " AND ..." filters on principal, product group and product.
+INSERT INTO [SQL_Statements] ([Name], [SQL_Statement], [Order_By]) VALUES ('grdStockPutAwayGet',
+ 'SELECT * FROM (SELECT 0 AS [ID], 0 AS [PutAwayID], [WMS_ProdWHBatchBin].[ID] AS [ProdWHBatchBinID], [WMS_ProdWHBatchBin].[PrincipalID], [WMS_ProdWHBatchBin].[ProductID],
+ [Product].[Code] AS [ProductCode], [Product].[ShortDescription] AS [ProductDesc], [Product].[ProductGroupID], [WMS_ProdWHBatchBin].[Serial_Batch] AS [SerialBatch],
+ [WMS_ProdWHBatchBin].[GradeID], [WMS_ProdWHBatchBin].[UseByDate], [WMS_ProdWHBatchBin].[MfgDate], [WMS_ProdWHBatchBin].[StockNotesID],
+ CASE WHEN 1 = 0 THEN 0 %JoinStockLevels% ELSE [WMS_ProdWHBatchBin].[SOHQty] - [WMS_ProdWHBatchBin].[ReservedQty] END AS [StockQty],
+ 0 AS [PickedQty], 0 AS [BinLocationID], '''' AS [BinLocationCode], '''' AS [BinLocationDesc], 0 AS [BinIsFull], 0 AS [QtyUsedNow], 0 AS [PackageID], 0 AS [PackageQty],
+ %IsSelected% AS [IsSelected], 0 AS [IsProcessed], 0 AS [UOMID] %BatchCardFields%
+ FROM [WMS_ProdWHBatchBin] INNER JOIN [Product] ON [Product].[ID] = [WMS_ProdWHBatchBin].[ProductID] %InnerJoins%
+ WHERE [WMS_ProdWHBatchBin].[WarehouseID] = %WarehouseID% AND [WMS_ProdWHBatchBin].[BinLocationID] = %BinLocationID%
+ AND [WMS_ProdWHBatchBin].[SOHQty] - [WMS_ProdWHBatchBin].[ReservedQty] > 0) AS [Stock] WHERE 1 = 1 %Generate_Where% ',
+ '[ProductCode], [SerialBatch]')
+INSERT INTO [SQL_Statements] ([Name], [SQL_Statement], [Order_By]) VALUES ('grdStockPutawayProduct',
+ 'SELECT [WMS_PutAwayLine].[ID], [WMS_PutAwayLine].[PutAwayID], [WMS_PutAwayLine].[PrincipalID], [WMS_PutAwayLine].[ProductID], [Product].[Code] AS [ProductCode],
+ [Product].[ShortDescription] AS [ProductDesc], [Product].[ProductGroupID], [WMS_PutAwayLine].[UOMID], [WMS_PutAwayLine].[StockQty], [WMS_PutAwayLine].[PickedQty], %IsSelected% AS [IsSelected]
+ FROM [WMS_PutAwayLine] LEFT JOIN [Product] ON [Product].[ID] = [WMS_PutAwayLine].[ProductID] WHERE [WMS_PutAwayLine].[PutAwayID] = %PutAwayID% ',
+ '[Product].[Code]')
+INSERT INTO [SQL_Statements] ([Name], [SQL_Statement], [Order_By]) VALUES ('grdStockPutawayBatchBin',
+ 'SELECT [WMS_PutAwayBatchBin].[ID], [WMS_PutAwayBatchBin].[PutAwayID], [WMS_PutAwayBatchBin].[PrincipalID], [WMS_PutAwayBatchBin].[ProductID], [Product].[Code] AS [ProductCode],
+ [Product].[ShortDescription] AS [ProductDesc], 0 AS [ProdWHBatchBinID], [WMS_PutAwayBatchBin].[SerialBatch], [WMS_PutAwayBatchBin].[GradeID], [WMS_PutAwayBatchBin].[UseByDate],
+ [WMS_PutAwayBatchBin].[MfgDate], [WMS_PutAwayBatchBin].[StockQty], [WMS_PutAwayBatchBin].[PickedQty], [WMS_PutAwayBatchBin].[BinLocationID], [WMS_BinLocation].[Code] AS [BinLocationCode],
+ [WMS_BinLocation].[Description] AS [BinLocationDesc], 0 AS [BinIsFull], 0 AS [QtyUsedNow], [WMS_PutAwayBatchBin].[UOMID], [WMS_PutAwayBatchBin].[PackageID], 0 AS [PackageQty],
+ [WMS_PutAwayBatchBin].[MixName], [WMS_PutAwayBatchBin].[IssueNo], [WMS_PutAwayBatchBin].[StockNotesID], 0 AS [IsProcessed]
+ FROM [WMS_PutAwayBatchBin] LEFT JOIN [Product] ON [Product].[ID] = [WMS_PutAwayBatchBin].[ProductID] LEFT JOIN [WMS_BinLocation] ON [WMS_BinLocation].[ID] = [WMS_PutAwayBatchBin].[BinLocationID]
+ WHERE [WMS_PutAwayBatchBin].[PutAwayID] = %PutAwayID% ',
+ '[Product].[Code], [WMS_BinLocation].[Code]')
+-- The lines of the packages (pallets) a put-away moves: %OtherPackageID% lists ", <PackageID>" each.
+INSERT INTO [SQL_Statements] ([Name], [SQL_Statement], [Order_By]) VALUES ('grdStockPutawayPalletLines',
+ 'SELECT [WMS_PackageLine].* FROM [WMS_PackageLine] WHERE [WMS_PackageLine].[PackageID] IN (0 %OtherPackageID%) ', '[WMS_PackageLine].[ID]')
+-- A stocktake's lines (clsStocktakeLine.GetStocktakeLines adds " AND ..." and the order).
+INSERT INTO [SQL_Statements] ([Name], [SQL_Statement], [Order_By]) VALUES ('grdStocktakeLines',
+ 'SELECT [StocktakeLine].*, [Product].[Code] AS [ProductCode], [Product].[ShortDescription] AS [ProductDesc], [WMS_BinLocation].[Code] AS [BinLocationCode]
+ FROM [StocktakeLine] LEFT JOIN [Product] ON [Product].[ID] = [StocktakeLine].[ProductID] LEFT JOIN [WMS_BinLocation] ON [WMS_BinLocation].[ID] = [StocktakeLine].[BinLocationID]
+ WHERE [StocktakeLine].[StocktakeID] = %StocktakeID% ',
+ '[StocktakeLine].[PageNo], [StocktakeLine].[LineNo]')
+-- A stock order's pre-planned bins, the quantity as QtyPreBooked (clsStockOrderPrePlanning).
+INSERT INTO [SQL_Statements] ([Name], [SQL_Statement], [Order_By]) VALUES ('grdStockOrderPrePlanningLines',
+ 'SELECT [StockOrderPrePlanning].[ID], [StockOrderPrePlanning].[StockOrderLineID], [StockOrderPrePlanning].[BinLocationID], [WMS_BinLocation].[Code] AS [BinLocationCode],
+ [StockOrderPrePlanning].[Qty] AS [QtyPreBooked] FROM [StockOrderPrePlanning] INNER JOIN [StockOrderLine] ON [StockOrderLine].[ID] = [StockOrderPrePlanning].[StockOrderLineID]
+ LEFT JOIN [WMS_BinLocation] ON [WMS_BinLocation].[ID] = [StockOrderPrePlanning].[BinLocationID] WHERE [StockOrderLine].[StockOrderID] = %StockOrderID% ORDER BY [StockOrderPrePlanning].[ID] ', '')
+GO
+
 -- Finance: invoices, journals, GL
 -- The company's own details, one row (clsCompanyInfo); OperCurrencyID is the operating currency
 -- that journal posting books as currency 0.

@@ -173,7 +173,7 @@ Public Class clsStocktakeLine
                 sSQL += ", " & .ReasonID
                 sSQL += ", " & typConnection.dbcConnector.Str2SQL(.LineNotes)
                 sSQL += ", " & typConnection.dbcConnector.Str2SQL(.ManualReason)
-                sSQL += ", " & .StockNotesID
+                sSQL += ", " & typConnection.dbcConnector.Str2SQL(.StockNotesID)
                 sSQL += " ) "
 
             End With
@@ -219,7 +219,7 @@ Public Class clsStocktakeLine
                 sSQL += ", [ReasonID] = " & .ReasonID
                 sSQL += ", [LineNotes] = " & typConnection.dbcConnector.Str2SQL(.LineNotes)
                 sSQL += ", [ManualReason] = " & typConnection.dbcConnector.Str2SQL(.ManualReason)
-                sSQL += ", [StockNotesID] = " & .StockNotesID
+                sSQL += ", [StockNotesID] = " & typConnection.dbcConnector.Str2SQL(.StockNotesID)
                 sSQL += " WHERE "
                 sSQL += " [ID] "
                 sSQL += " = "

@@ -124,4 +124,103 @@ Public Class WarehouseJobTests
         Assert.Contains("holds 3", dtQueue.Rows(0)("LastError").ToString)
     End Sub
 
+    <Fact>
+    Public Sub AWarehouseIsSavedWithItsIDAndTwoBinsInIt()
+        Dim typWarehouse As New cls_WMS_Warehouse With {.Code = "WH2", .Description = "Second warehouse"}
+        typWarehouse.WarehouseTargets.Add(New cls_WMS_WarehouseTargets With {.TargetMonth = 1, .StoreTarget = 5000})
+        Assert.True(DBStructure.clsWarehouse.InsertWarehouse(typWarehouse, gtypConnection))
+        Assert.Equal(CLng(Scalar("SELECT [ID] FROM [WMS_Warehouse] WHERE [Code] = 'WH2'")), typWarehouse.ID)
+        Assert.Equal(typWarehouse.ID, CLng(Scalar("SELECT [WarehouseID] FROM [WMS_WarehouseTargets]")))
+
+        For Each sBin As String In {"B-01", "B-02"}
+            Dim typBin As New cls_WMS_BinLocation With {.Code = sBin, .Description = sBin, .WarehouseID = typWarehouse.ID, .Active = YesNoType.Yes}
+            Assert.True(DBStructure.clsBinLocation.InsertBinLocation(typBin, gtypConnection))
+            Assert.True(typBin.ID > 0)
+        Next
+        Assert.Equal(2L, CLng(Scalar("SELECT COUNT(*) FROM [WMS_BinLocation] WHERE [WarehouseID] = @ID", New Hashtable From {{"@ID", typWarehouse.ID}})))
+        Assert.Equal("", gchlHandler.GetMessageHistory())
+    End Sub
+
+    ''' <summary>What the handler and the database reported, for a failed step.</summary>
+    Private Shared Function Why() As String
+        Return gchlHandler.GetMessageHistory() & " " & gtypConnection.dbcConnector.GetErrorException?.Message
+    End Function
+
+    ''' <summary>A further bin of the warehouse, as the bin screen saves it; its ID.</summary>
+    Private Function NewBin(ByVal sCode As String) As Long
+        Dim typBin As New cls_WMS_BinLocation With {.Code = sCode, .Description = sCode, .WarehouseID = _lWarehouseID, .Active = YesNoType.Yes}
+        Assert.True(DBStructure.clsBinLocation.InsertBinLocation(typBin, gtypConnection), Why())
+        Return typBin.ID
+    End Function
+
+    ''' <summary>The product's stock on hand in one bin.</summary>
+    Private Shared Function BinStock(ByVal lBinID As Long) As Decimal
+        Return CDec(Scalar("SELECT ISNULL(SUM([SOHQty]), 0) FROM [WMS_ProdWHBatchBin] WHERE [BinLocationID] = @BinID", New Hashtable From {{"@BinID", lBinID}}))
+    End Function
+
+    <Fact>
+    Public Sub AStockOrderOfTwoLinesIsSavedAndListed()
+        ' The header as the stock order screen starts it, then the order saved with its two lines.
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [StockOrder] ([OrderNo], [BackOrderNo], [PrincipalID], [WarehouseID], [OrderDate]) VALUES ('SO1', '00', @PrincipalID, @WarehouseID, GETDATE())",
+                                                        New Hashtable From {{"@PrincipalID", _lPrincipalID}, {"@WarehouseID", _lWarehouseID}}))
+        Dim typStockOrder As cls_StockOrder = DBStructure.clsStockOrder.GetStockOrder(gtypConnection.dbcConnector.Identity, gtypConnection)
+        typStockOrder.Reference = "Two lines"
+        typStockOrder.StockOrderLines = {New cls_StockOrderLine With {.LineNumber = "1", .ProductID = _lProductID, .QtyOrdered = 10, .SOHQtyOrdered = 10},
+                                         New cls_StockOrderLine With {.LineNumber = "2", .ProductID = _lProductID, .QtyOrdered = 5, .SOHQtyOrdered = 5}}
+        Assert.True(DBStructure.clsStockOrder.UpdateStockOrder(typStockOrder, False, gtypConnection, Nothing))
+
+        Dim lstOrders As List(Of cls_StockOrder) = DBStructure.clsStockOrder.GetStockOrderList(" WHERE [StockOrder].[OrderNo] = 'SO1' ", gtypConnection)
+        Assert.Equal("Two lines", Assert.Single(lstOrders).Reference)
+        Assert.Equal({10.0, 5.0}, lstOrders(0).StockOrderLines.Select(Function(typLine) typLine.QtyOrdered).ToArray)
+        Assert.Equal("", gchlHandler.GetMessageHistory())
+    End Sub
+
+    <Fact>
+    Public Sub StockInTheReceiptBinIsPutAwayIntoTwoBins()
+        Assert.True(Adjust(15))
+        Dim lBin2 As Long = NewBin("A-02"), lBin3 As Long = NewBin("A-03")
+        Dim typPutAway As New cls_WMS_PutAway With {.PutAwayDate = Today, .WarehouseID = _lWarehouseID, .BinLocationID = _lBinID, .PrincipalID = _lPrincipalID,
+            .SystemType = e_SystemType.WMS, .LastUserID = gchlHandler.UserID, .EnteredByID = gchlHandler.UserID,
+            .StatusID = DBStructure.clsParamVar.GetID(gtypConnection, "PUT_AWAY_STATUS", ePutawayStatus.NotStarted, ReturnTypes.NumField1, False)}
+        typPutAway.Lines.Add(New cls_WMS_PutAwayLine With {.ProductID = _lProductID, .PrincipalID = _lPrincipalID, .StockQty = 15, .PickedQty = 15})
+        typPutAway.BatchBins.Add(New cls_WMS_PutAwayBatchBin With {.ProductID = _lProductID, .PrincipalID = _lPrincipalID, .BinLocationID = lBin2, .StockQty = 15, .PickedQty = 10})
+        typPutAway.BatchBins.Add(New cls_WMS_PutAwayBatchBin With {.ProductID = _lProductID, .PrincipalID = _lPrincipalID, .BinLocationID = lBin3, .StockQty = 15, .PickedQty = 5})
+
+        ' Saved: numbered, and the stock to move is reserved in the receipt bin.
+        Assert.True(DBStructure.clsPutAway.InsertWMS_PutAway(typPutAway, False, gtypConnection), Why())
+        Assert.Equal("PA000001", typPutAway.PutAwayNo)
+        Assert.Equal(15D, CDec(Scalar("SELECT [ReservedQty] FROM [WMS_ProdWHBatchBin] WHERE [BinLocationID] = @BinID", New Hashtable From {{"@BinID", _lBinID}})))
+
+        ' Completed: the stock stands in the two bins.
+        typPutAway.StatusID = DBStructure.clsParamVar.GetID(gtypConnection, "PUT_AWAY_STATUS", ePutawayStatus.Complete, ReturnTypes.NumField1, False)
+        Assert.True(DBStructure.clsPutAway.UpdateWMS_PutAway(typPutAway, True, gtypConnection), Why())
+        Assert.Equal({0D, 10D, 5D}, {BinStock(_lBinID), BinStock(lBin2), BinStock(lBin3)})
+        Assert.Equal({15D, 15D, 15D}, Stock())
+        Assert.Equal("", gchlHandler.GetMessageHistory())
+    End Sub
+
+    <Fact>
+    Public Sub AStocktakeIsCountedAndSummarised()
+        Assert.True(Adjust(12))
+        Dim lBatchBinID As Long = CLng(Scalar("SELECT [ID] FROM [WMS_ProdWHBatchBin]"))
+        ' The stocktake's line of the bin, as the stocktake screen creates it.
+        Assert.True(DBStructure.clsStocktakeLine.InsertStocktakeLine(New cls_StocktakeLine With {.StocktakeID = 1, .WHBatchBinID = lBatchBinID, .WarehouseID = _lWarehouseID,
+            .PrincipalID = _lPrincipalID, .BinLocationID = _lBinID, .ProductID = _lProductID, .SOHQty = 12, .PageNo = 1, .LineNo = 1}, gtypConnection), Why())
+
+        ' Counted twice on the count screen, then summarised.
+        Dim dtvLines As DataView = DBStructure.clsStocktakeLine.GetStocktakeLines(1, False, gtypConnection)
+        Assert.Equal("BOLT", Assert.Single(dtvLines.Cast(Of DataRowView)).Item("ProductCode").ToString)
+        Dim typLines() As cls_StocktakeLine = {DBStructure.clsStocktakeLine.Populate_StocktakeLine(dtvLines, gtypConnection)}
+        typLines(0).CountLines.Add(New cls_StocktakeLineCount With {.CountQty = 7, .EnteredQty = 7, .EnteredByID = gchlHandler.UserID, .EnteredDate = Now})
+        typLines(0).CountLines.Add(New cls_StocktakeLineCount With {.CountQty = 4, .EnteredQty = 4, .EnteredByID = gchlHandler.UserID, .EnteredDate = Now})
+        With gtypConnection.dbcConnector
+            Assert.True(.BeginTransaction(), Why())
+            Assert.True(DBStructure.clsStocktakeLineCount.SaveCountLines(typLines, 0, gtypConnection), Why())
+            Assert.True(DBStructure.clsStocktakeLineCount.SummariseCountLines(New cls_Stocktake With {.ID = 1}, gtypConnection), Why())
+            Assert.True(.CommitTransaction(), Why())
+        End With
+        Assert.Equal(11D, CDec(DBStructure.clsStocktakeLine.GetStocktakeLines(1, False, gtypConnection)(0)("CountQty")))
+        Assert.Equal("", gchlHandler.GetMessageHistory())
+    End Sub
+
 End Class
