@@ -216,30 +216,36 @@ Public Class clsCustomerOrderLine
 
     ''' <summary>
     ''' The stock transactions of the order's despatch: for each batch line with stock shipped, the
-    ''' shipped stock taken out (STOCKDESPATCH) of where it stands: the order's dispatch bin once it
-    ''' was picked there, else the batch line's own bin. With bMovingStock (an order already
-    ''' despatched) the stock is only moved, so the transactions are STOCKMOVEMENT.
+    ''' shipped stock taken out (STOCKDESPATCH) of where it stands: the order's dispatch bin where a
+    ''' pick moved the stock there (WasPicked, and a dispatch bin that none of its batch lines was
+    ''' picked from), else the bin each batch line was picked from. With bMovingStock (an order
+    ''' already despatched) the stock is only moved, so the transactions are STOCKMOVEMENT.
     ''' </summary>
     Public Shared Function PopulateStockTransactions(ByVal typCustomerOrder As cls_CustomerOrder, ByVal bMovingStock As Boolean, ByVal typConnection As IConnectionVars) As List(Of cls_WMS_StockTransaction)
         Dim lstTransactions As New List(Of cls_WMS_StockTransaction)
         Try
-            Dim bFromDispatchBin As Boolean = (typCustomerOrder.WasPicked = YesNoType.Yes AndAlso typCustomerOrder.DispatchBinID > 0)
+            Dim lstShipped As New List(Of Tuple(Of cls_CustomerOrderLine, cls_CustomerOrderBatchDetail, cls_WMS_ProdWHBatchBin))
             For Each typLine As cls_CustomerOrderLine In typCustomerOrder.CustomerOrderLines
                 If typLine.BatchDetailLines Is Nothing Then Continue For
                 For Each typBatch As cls_CustomerOrderBatchDetail In typLine.BatchDetailLines
                     If typBatch.SOHQtyShipped = 0 OrElse typBatch.ProdWHBatchBinID <= 0 Then Continue For
                     Dim typBatchBin As cls_WMS_ProdWHBatchBin = clsProductWarehouseBatchBin.GetWMS_ProdWHBatchBin(typBatch.ProdWHBatchBinID, typConnection)
-                    If typBatchBin Is Nothing OrElse typBatchBin.ID = 0 Then Continue For
-                    lstTransactions.Add(New cls_WMS_StockTransaction With {
-                        .PrincipalID = typCustomerOrder.PrincipalID, .WarehouseID = typCustomerOrder.WarehouseID, .ProductID = typBatchBin.ProductID,
-                        .BinLocationID = If(bFromDispatchBin, typCustomerOrder.DispatchBinID, typBatchBin.BinLocationID), .Serial_Batch = typBatchBin.Serial_Batch,
-                        .GradeID = typBatchBin.GradeID, .UseByDate = typBatchBin.UseByDate, .MfgDate = typBatchBin.MfgDate, .PackageID = typBatch.PackageID,
-                        .TransactionType = If(bMovingStock, StockTransType.STOCKMOVEMENT, StockTransType.STOCKDESPATCH), .TransactionDate = Now,
-                        .DocumentDate = If(typCustomerOrder.DespatchDate = Date.MinValue, Today, typCustomerOrder.DespatchDate), .ReferenceID = typCustomerOrder.ID,
-                        .ReferenceDetailLineID = typLine.ID, .UserID = typConnection.chlHandler.UserID, .UOMID = typLine.ProductUOMID,
-                        .Reference = typCustomerOrder.OrderNo, .StockNotesID = typBatch._StockNotesID,
-                        .Qty = -typBatch.SOHQtyShipped, .TransactionQty = -CDbl(typBatch.QtyShipped)})
+                    If typBatchBin IsNot Nothing AndAlso typBatchBin.ID <> 0 Then lstShipped.Add(Tuple.Create(typLine, typBatch, typBatchBin))
                 Next
+            Next
+            Dim bFromDispatchBin As Boolean = (typCustomerOrder.WasPicked = YesNoType.Yes AndAlso typCustomerOrder.DispatchBinID > 0 AndAlso
+                                               Not lstShipped.Exists(Function(typShipped) typShipped.Item3.BinLocationID = typCustomerOrder.DispatchBinID))
+            For Each typShipped In lstShipped
+                Dim typLine As cls_CustomerOrderLine = typShipped.Item1, typBatch As cls_CustomerOrderBatchDetail = typShipped.Item2, typBatchBin As cls_WMS_ProdWHBatchBin = typShipped.Item3
+                lstTransactions.Add(New cls_WMS_StockTransaction With {
+                    .PrincipalID = typCustomerOrder.PrincipalID, .WarehouseID = typCustomerOrder.WarehouseID, .ProductID = typBatchBin.ProductID,
+                    .BinLocationID = If(bFromDispatchBin, typCustomerOrder.DispatchBinID, typBatchBin.BinLocationID), .Serial_Batch = typBatchBin.Serial_Batch,
+                    .GradeID = typBatchBin.GradeID, .UseByDate = typBatchBin.UseByDate, .MfgDate = typBatchBin.MfgDate, .PackageID = typBatch.PackageID,
+                    .TransactionType = If(bMovingStock, StockTransType.STOCKMOVEMENT, StockTransType.STOCKDESPATCH), .TransactionDate = Now,
+                    .DocumentDate = If(typCustomerOrder.DespatchDate = Date.MinValue, Today, typCustomerOrder.DespatchDate), .ReferenceID = typCustomerOrder.ID,
+                    .ReferenceDetailLineID = typLine.ID, .UserID = typConnection.chlHandler.UserID, .UOMID = typLine.ProductUOMID,
+                    .Reference = typCustomerOrder.OrderNo, .StockNotesID = typBatch._StockNotesID,
+                    .Qty = -typBatch.SOHQtyShipped, .TransactionQty = -CDbl(typBatch.QtyShipped)})
             Next
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)

@@ -10,10 +10,10 @@ Imports LANTAVIA.Interfaces
 ''' </summary>
 Public Class clsSalesOrderLine
 
-    ' The template lines' SQL for the order lines: [SalesOrderLine_Template] / [SalesOrder_Template]
+    ' The template lines' SQL for the order lines: [SalesOrderLine_Template] (in either case) / [SalesOrder_Template]
     ' become [SalesOrderLine] / [SalesOrder].
     Private Shared Function ForOrderTables(ByVal sTemplateSQL As String) As String
-        Return sTemplateSQL.Replace("SalesOrderLine_Template", "SalesOrderLine").Replace("SalesOrder_Template", "SalesOrder")
+        Return Replace(sTemplateSQL, "SalesOrderLine_Template", "SalesOrderLine", Compare:=CompareMethod.Text).Replace("SalesOrder_Template", "SalesOrder")
     End Function
 
     Public Shared Function GetSQL_SalesOrderLine(ByVal typConnection As IConnectionVars, Optional ByVal sCondition As String = "", Optional ByVal bInclProductImage As Boolean = False) As String

@@ -12,7 +12,7 @@ Public Class clsSalesOrderLine_Quote
 
     ' The template lines' SQL for the quote lines.
     Private Shared Function ForQuoteTables(ByVal sTemplateSQL As String) As String
-        Return sTemplateSQL.Replace("SalesOrderLine_Template", "SalesOrderLine_Quote").Replace("SalesOrder_Template", "SalesOrder_Quote")
+        Return Replace(sTemplateSQL, "SalesOrderLine_Template", "SalesOrderLine_Quote", Compare:=CompareMethod.Text).Replace("SalesOrder_Template", "SalesOrder_Quote")
     End Function
 
     Public Shared Function GetSQL_SalesOrderLine(ByVal typConnection As IConnectionVars, Optional ByVal sCondition As String = "", Optional ByVal bInclProductImage As Boolean = False) As String

@@ -35,14 +35,17 @@ Public Class clsWarehousePricing_CustomerOrder
     End Sub
 
     ''' <summary>
-    ''' The order is changed in place. False for a zero pricing code, a missing order, a pricing
+    ''' The order is changed in place. False for a zero pricing code (reported), a missing order, a pricing
     ''' code that fails to load, a charge with no rate where REQUIRE_EXTRA_CHARGE_RATE is set, or
     ''' an exception; True without touching anything when document pricing is disabled.
     ''' </summary>
     Public Function Calculate(ByRef typCustomerOrder As cls_CustomerOrder) As Boolean Implements ICustomerOrderPricingInterface.Calculate
         Calculate = False
         Try
-            If _lPricingCodeID = 0 Then Exit Function
+            If _lPricingCodeID = 0 Then
+                _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, "The order is not priced: no warehouse pricing code SR (PRICING_CODE) is set up.", MsgBoxStyle.Exclamation)
+                Exit Function
+            End If
             If typCustomerOrder Is Nothing Then Exit Function
 
             If Val(_typPricingDefaults.GetValue("DISABLE_DOCUMENT_PRICING", EnumReturnValue.eValue)) = Val(clsYesNoVar.GetValue(_typConnection, YesNoType.eYes, ReturnTypes.Code)) Then

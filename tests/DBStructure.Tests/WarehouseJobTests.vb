@@ -54,30 +54,32 @@ Public Class WarehouseJobTests
     End Function
 
     ''' <summary>A stock adjustment of dQty into (or out of) the bin, as the stock adjustment screen saves it.</summary>
-    Private Function Adjust(ByVal dQty As Decimal) As Boolean
+    Private Function Adjust(ByVal dQty As Decimal, Optional ByVal lBinID As Long = 0) As Boolean
         Return DBStructure.clsStockAdjustment.SaveStockAdjustment({New cls_WMS_StockTransaction With {
-            .PrincipalID = _lPrincipalID, .WarehouseID = _lWarehouseID, .ProductID = _lProductID, .BinLocationID = _lBinID, .Qty = dQty, .TransactionQty = dQty,
+            .PrincipalID = _lPrincipalID, .WarehouseID = _lWarehouseID, .ProductID = _lProductID, .BinLocationID = If(lBinID = 0, _lBinID, lBinID), .Qty = dQty, .TransactionQty = dQty,
             .TransactionType = StockTransType.STOCKADJUST, .TransactionDate = Now, .DocumentDate = Today, .UserID = gchlHandler.UserID, .Reference = "Count"}}, gtypConnection)
     End Function
 
     ''' <summary>
-    ''' A customer order of dQty, picked from the bin's stock row, saved as the cross-dock order is and
-    ''' queued for despatch as the pick screens queue it; its ID.
+    ''' A customer order of a line per pick (dQty from the stock row of a bin, the first bin's by default),
+    ''' saved as the cross-dock order is and queued for despatch as the pick screens queue it; its ID.
     ''' </summary>
-    Private Function QueuePickedOrder(ByVal dQty As Double) As Long
-        Dim lBatchBinID As Long = CLng(Scalar("SELECT [ID] FROM [WMS_ProdWHBatchBin]"))
+    Private Function QueuePickedOrder(ParamArray aryPicks() As (dQty As Double, lBinID As Long)) As Long
         Dim typOrder As New cls_CustomerOrder With {.OrderNo = "CO1", .CustomerID = _lDebtorID, .PrincipalID = _lPrincipalID, .WarehouseID = _lWarehouseID,
             .OrderDate = Today, .DeliveryDate = Today, .DateEntered = Now, .LastUpdated = Now, .WasPicked = YesNoType.Yes, .DeliveryRequired = YesNoType.No,
             .OperationalStatusID = DBStructure.clsCustomerOrderPhysicalStatusVariables.GetStatusID(eCustOrdPhysicalStatus.Picked, gtypConnection)}
-        typOrder.CustomerOrderLines.Add(New cls_CustomerOrderLine With {.LineNumber = "1", .ProductID = _lProductID, .QtyOrdered = dQty, .SOHQuantity = dQty, .QtyShipped = dQty})
+        For iLine As Integer = 0 To aryPicks.Length - 1
+            typOrder.CustomerOrderLines.Add(New cls_CustomerOrderLine With {.LineNumber = CStr(iLine + 1), .ProductID = _lProductID, .QtyOrdered = aryPicks(iLine).dQty, .SOHQuantity = aryPicks(iLine).dQty, .QtyShipped = aryPicks(iLine).dQty})
+        Next
         With gtypConnection.dbcConnector
             Assert.True(.BeginTransaction())
             Assert.True(.ExecTransaction(DBStructure.clsCustomerOrder.GetSQL_Insert_CustomerOrder(typOrder, gtypConnection)))
             typOrder.ID = .Identity
             Assert.True(DBStructure.clsCustomerOrder.UpdateCustomerOrder(typOrder, False, False, gtypConnection, Nothing, True))
-            Assert.True(DBStructure.clsCustomerOrderBatchDetail.SaveCustomerOrderBatchDetais(New List(Of cls_CustomerOrderBatchDetail) From {New cls_CustomerOrderBatchDetail With {
-                .CustomerOrderID = typOrder.ID, .CustomerOrderLineID = typOrder.CustomerOrderLines(0).ID, .ProductID = _lProductID, .ProdWHBatchBinID = lBatchBinID,
-                .QtyOrdered = dQty, .SOHQtyOrdered = dQty, .QtyPicked = dQty, .QtyShipped = dQty, .SOHQtyShipped = dQty, .PickedFlag = YesNoType.Yes}}, gtypConnection))
+            Assert.True(DBStructure.clsCustomerOrderBatchDetail.SaveCustomerOrderBatchDetais(aryPicks.Select(Function(typPick, iLine) New cls_CustomerOrderBatchDetail With {
+                .CustomerOrderID = typOrder.ID, .CustomerOrderLineID = typOrder.CustomerOrderLines(iLine).ID, .ProductID = _lProductID,
+                .ProdWHBatchBinID = CLng(Scalar("SELECT [ID] FROM [WMS_ProdWHBatchBin] WHERE [BinLocationID] = @BinID", New Hashtable From {{"@BinID", If(typPick.lBinID = 0, _lBinID, typPick.lBinID)}})),
+                .QtyOrdered = CDec(typPick.dQty), .SOHQtyOrdered = CDec(typPick.dQty), .QtyPicked = typPick.dQty, .QtyShipped = CDec(typPick.dQty), .SOHQtyShipped = CDec(typPick.dQty), .PickedFlag = YesNoType.Yes}).ToList, gtypConnection))
             Assert.True(.CommitTransaction())
             Assert.True(.ExecSQL("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [UserID]) VALUES (@Type, @OrderID, @Action, GETDATE(), @UserID)",
                                  New Hashtable From {{"@Type", CInt(eServerQueueReferenceType.CustomerOrder)}, {"@OrderID", typOrder.ID}, {"@Action", CInt(eServerQueueAction.Despatch)}, {"@UserID", gchlHandler.UserID}}))
@@ -93,7 +95,7 @@ Public Class WarehouseJobTests
         Assert.Equal(1L, CLng(Scalar("SELECT COUNT(*) FROM [WMS_StockAdjustmentLine]")))
 
         ' Four despatched by the server's queue: out of every level, as one despatch transaction, the entry done, nothing reported.
-        Dim lOrderID As Long = QueuePickedOrder(4)
+        Dim lOrderID As Long = QueuePickedOrder((4, 0))
         DBStructure.clsServerQueue.ProcessQueue(gtypConnection, Nothing, True)
         Assert.Equal(0L, CLng(Scalar("SELECT COUNT(*) FROM [ServerQueue]")))
         Assert.Equal({6D, 6D, 6D}, Stock())
@@ -113,7 +115,7 @@ Public Class WarehouseJobTests
         Assert.Equal(1L, CLng(Scalar("SELECT COUNT(*) FROM [WMS_StockTransaction]")))
 
         ' Despatching five: the order is left as it was, the entry stays for another attempt and tells why.
-        QueuePickedOrder(5)
+        QueuePickedOrder((5, 0))
         DBStructure.clsServerQueue.ProcessQueue(gtypConnection, Nothing, True)
         Assert.Equal({3D, 3D, 3D}, Stock())
         Assert.Equal(1L, CLng(Scalar("SELECT COUNT(*) FROM [WMS_StockTransaction]")))
@@ -221,6 +223,27 @@ Public Class WarehouseJobTests
         End With
         Assert.Equal(11D, CDec(DBStructure.clsStocktakeLine.GetStocktakeLines(1, False, gtypConnection)(0)("CountQty")))
         Assert.Equal("", gchlHandler.GetMessageHistory())
+    End Sub
+
+    <Fact>
+    Public Sub AnOrderPickedFromTwoBinsIsDespatchedOutOfEachBin()
+        Dim lBin2 As Long = NewBin("A-02")
+        Assert.True(Adjust(6))
+        Assert.True(Adjust(4, lBin2))
+
+        ' Five from the first bin, three from the second, no pick moving the stock to a despatch bin.
+        QueuePickedOrder((5, 0), (3, lBin2))
+        DBStructure.clsServerQueue.ProcessQueue(gtypConnection, Nothing, True)
+        Assert.Equal(0L, CLng(Scalar("SELECT COUNT(*) FROM [ServerQueue]")))
+        Assert.Equal({1D, 1D}, {BinStock(_lBinID), BinStock(lBin2)})
+        Assert.Equal("", gchlHandler.GetMessageHistory())
+    End Sub
+
+    <Fact>
+    Public Sub ACustomerOrderIsNotRepricedWithoutAWarehousePricingCode_AndSaysWhy()
+        Dim typOrder As New cls_CustomerOrder With {.OrderNo = "CO2", .CustomerID = _lDebtorID, .PrincipalID = _lPrincipalID, .WarehouseID = _lWarehouseID, .OrderDate = Today}
+        Assert.False(New DBStructure.CustomerOrder(gtypConnection).Calculate(typOrder))
+        Assert.Contains("no warehouse pricing code SR", gchlHandler.GetMessageHistory())
     End Sub
 
 End Class
