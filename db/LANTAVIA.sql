@@ -8089,6 +8089,7 @@ CREATE TABLE [ServerStockOrderReceiptBatches] (
     [SerialBatch] nvarchar(255) NULL,
     [QtyOrdered] decimal(18,6) NULL DEFAULT 0,
     [QtyReceived] decimal(18,6) NULL DEFAULT 0,
+    [SOHQtyReceived] decimal(18,6) NULL DEFAULT 0,
     [UOMID] bigint NULL DEFAULT 0,
     [GradeID] bigint NULL DEFAULT 0,
     [UseByDate] datetime NULL,

@@ -1,0 +1,152 @@
+Imports LANTAVIA.Entities
+Imports LANTAVIA.Enums
+Imports TalleRel
+Imports Xunit
+
+''' <summary>
+''' Warehouse (job 25) through the server's queue, started behind the refused licence check as the
+''' other server tests start it: from the client's start, a warehouse of a receipt bin and two
+''' storage bins, a stock order received through the receipt queue and put away, and a customer
+''' order picked from two bins and despatched through the pick and despatch queues.
+''' </summary>
+Public Class WarehouseQueueTests
+    Private Shared _iWarehouse As Integer
+
+    Private ReadOnly _typConnection As LANTAVIA.Interfaces.IConnectionVars
+    Private ReadOnly _lPrincipalID, _lWarehouseID, _lReceiptBinID, _lProductID As Long
+    Private ReadOnly _lBinIDs(1) As Long
+
+    ''' <summary>The client started and its user logged in; a warehouse of its own (each test one) with its bins, a principal and a product.</summary>
+    Public Sub New()
+        ServerTests.Prepare()
+        Assert.True(Client.Mod_Start.Initialise())
+        Client.Mod_Start.gchlHandler.SuppressMessages = True
+        Assert.True(Client.Mod_Start.gsecSecurity.Login("admin", "admin", False))
+        _typConnection = Client.Mod_Start.gtypConnection
+        _iWarehouse += 1
+
+        Dim typWarehouse As New cls_WMS_Warehouse With {.Code = "WHQ" & _iWarehouse, .Description = "Queue warehouse " & _iWarehouse}
+        Assert.True(DBStructure.clsWarehouse.InsertWarehouse(typWarehouse, _typConnection), Why())
+        _lWarehouseID = typWarehouse.ID
+        _lReceiptBinID = NewBin("R")
+        _lBinIDs(0) = NewBin("A")
+        _lBinIDs(1) = NewBin("B")
+        ' What the principal and product screens would have saved.
+        With _typConnection.dbcConnector
+            Assert.True(.ExecSQL("INSERT INTO [WMS_Principal] ([CustomerID]) VALUES (0)"))
+            _lPrincipalID = .Identity
+            Assert.True(.ExecSQL("INSERT INTO [Product] ([Code], [ShortDescription], [LongDescription]) VALUES (@Code, @Code, @Code)", New Hashtable From {{"@Code", "NUT" & _iWarehouse}}))
+            _lProductID = .Identity
+        End With
+        Assert.True(DBStructure.clsProductWarehouse.InsertWMS_ProdWH(_typConnection, New cls_WMS_ProdWH With {.ProductID = _lProductID, .WarehouseID = _lWarehouseID, .PrincipalID = _lPrincipalID, .Active = YesNoType.Yes}))
+        Client.Mod_Start.gchlHandler.GetMessageHistory()
+    End Sub
+
+    Private Function NewBin(ByVal sCode As String) As Long
+        Dim typBin As New cls_WMS_BinLocation With {.Code = sCode & "-" & _iWarehouse, .Description = sCode, .WarehouseID = _lWarehouseID, .Active = YesNoType.Yes}
+        Assert.True(DBStructure.clsBinLocation.InsertBinLocation(typBin, _typConnection), Why())
+        Return typBin.ID
+    End Function
+
+    Private Function Why() As String
+        Return Client.Mod_Start.gchlHandler.GetMessageHistory() & " " & _typConnection.dbcConnector.GetErrorException?.Message
+    End Function
+
+    Private Function Scalar(ByVal sSQL As String, ByVal htParameters As Hashtable) As Object
+        Return _typConnection.dbcConnector.GetDataSet(sSQL, "Table", htParameters).Tables(0).Rows(0)(0)
+    End Function
+
+    ''' <summary>The product's stock on hand in one bin.</summary>
+    Private Function BinStock(ByVal lBinID As Long) As Decimal
+        Return CDec(Scalar("SELECT ISNULL(SUM([SOHQty]), 0) FROM [WMS_ProdWHBatchBin] WHERE [ProductID] = @ProductID AND [BinLocationID] = @BinID", New Hashtable From {{"@ProductID", _lProductID}, {"@BinID", lBinID}}))
+    End Function
+
+    Private Sub Exec(ByVal sSQL As String, ByVal htParameters As Hashtable)
+        Assert.True(_typConnection.dbcConnector.ExecSQL(sSQL, htParameters), Why())
+    End Sub
+
+    ''' <summary>An entry of the server's queue, and the server's tasks run until the queue has none left for it.</summary>
+    Private Sub Queue(ByVal eType As eServerQueueReferenceType, ByVal lReferenceID As Long, ByVal eAction As eServerQueueAction)
+        Exec("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [UserID]) VALUES (@Type, @ID, @Action, GETDATE(), @UserID)",
+             New Hashtable From {{"@Type", CInt(eType)}, {"@ID", lReferenceID}, {"@Action", CInt(eAction)}, {"@UserID", Client.Mod_Start.gchlHandler.UserID}})
+        Assert.True(New clsServer().ProcessTalleRelTasks())
+        Dim sEntry As String = "SELECT * FROM [ServerQueue] WHERE [ReferenceTypeEnum] = " & CInt(eType) & " AND [ReferenceID] = " & lReferenceID
+        Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount(sEntry) = 0 OrElse ServerTests.RowCount(sEntry & " AND [NumberAttempts] > 0") > 0))
+        Dim dtEntry As DataTable = _typConnection.dbcConnector.GetDataSet(sEntry).Tables(0)
+        Assert.True(dtEntry.Rows.Count = 0, String.Concat(dtEntry.Rows.Cast(Of DataRow).Select(Function(row) row("LastError").ToString)))
+    End Sub
+
+    <Fact>
+    Public Sub AStockOrderOfTwoLinesIsReceivedThroughTheQueueAndPutAwayIntoTwoBins()
+        ' Saved on the client: the order started by the database, then its two lines.
+        Exec("EXEC InsertStockOrder @PrincipalID, @WarehouseID, 'Two lines', @UserID, '', ''", New Hashtable From {{"@PrincipalID", _lPrincipalID}, {"@WarehouseID", _lWarehouseID}, {"@UserID", Client.Mod_Start.gchlHandler.UserID}})
+        Dim typOrder As cls_StockOrder = DBStructure.clsStockOrder.GetStockOrder(_typConnection.dbcConnector.Identity, _typConnection)
+        typOrder.StockOrderLines = {New cls_StockOrderLine With {.LineNumber = "1", .ProductID = _lProductID, .QtyOrdered = 10, .SOHQtyOrdered = 10},
+                                    New cls_StockOrderLine With {.LineNumber = "2", .ProductID = _lProductID, .QtyOrdered = 5, .SOHQtyOrdered = 5}}
+        Assert.True(DBStructure.clsStockOrder.UpdateStockOrder(typOrder, False, _typConnection, Nothing), Why())
+
+        ' Received on a handheld into the receipt bin, and the receipt applied by the server's queue.
+        Exec("INSERT INTO [ServerStockOrderReceipt] ([StockOrderID], [PrincipalID], [WarehouseID], [IsNew], [Reference], [CustomerReference], [Instructions], [DeliveryDocketNo]) " &
+             "VALUES (@ID, @PrincipalID, @WarehouseID, 0, 'Two lines', '', '', 'DD1')", New Hashtable From {{"@ID", typOrder.ID}, {"@PrincipalID", _lPrincipalID}, {"@WarehouseID", _lWarehouseID}})
+        For Each typLine As cls_StockOrderLine In typOrder.StockOrderLines
+            Exec("INSERT INTO [ServerStockOrderReceiptBatches] ([StockOrderID], [StockOrderLineID], [ProductID], [SerialBatch], [QtyOrdered], [QtyReceived], [SOHQtyReceived], [BinLocationID], [ScannedFlag]) " &
+                 "VALUES (@ID, @LineID, @ProductID, '', @Qty, @Qty, @Qty, @BinID, 1)",
+                 New Hashtable From {{"@ID", typOrder.ID}, {"@LineID", typLine.ID}, {"@ProductID", _lProductID}, {"@Qty", typLine.QtyOrdered}, {"@BinID", _lReceiptBinID}})
+        Next
+        Queue(eServerQueueReferenceType.Receipt, typOrder.ID, eServerQueueAction.Update)
+        Assert.Equal(15D, BinStock(_lReceiptBinID))
+        Assert.Equal(DBStructure.clsParamVar.GetID(_typConnection, "STOCK_ORDER_STATUS", 2), CLng(Scalar("SELECT [StatusID] FROM [StockOrder] WHERE [ID] = @ID", New Hashtable From {{"@ID", typOrder.ID}})))
+
+        ' Put away on the client: ten to the first bin, five to the second.
+        Dim typPutAway As New cls_WMS_PutAway With {.PutAwayDate = Today, .WarehouseID = _lWarehouseID, .BinLocationID = _lReceiptBinID, .PrincipalID = _lPrincipalID,
+            .StockOrderID = typOrder.ID, .SystemType = e_SystemType.WMS, .LastUserID = Client.Mod_Start.gchlHandler.UserID, .EnteredByID = Client.Mod_Start.gchlHandler.UserID,
+            .StatusID = DBStructure.clsParamVar.GetID(_typConnection, "PUT_AWAY_STATUS", ePutawayStatus.Complete, ReturnTypes.NumField1, False)}
+        typPutAway.Lines.Add(New cls_WMS_PutAwayLine With {.ProductID = _lProductID, .PrincipalID = _lPrincipalID, .StockQty = 15, .PickedQty = 15})
+        typPutAway.BatchBins.Add(New cls_WMS_PutAwayBatchBin With {.ProductID = _lProductID, .PrincipalID = _lPrincipalID, .BinLocationID = _lBinIDs(0), .StockQty = 15, .PickedQty = 10})
+        typPutAway.BatchBins.Add(New cls_WMS_PutAwayBatchBin With {.ProductID = _lProductID, .PrincipalID = _lPrincipalID, .BinLocationID = _lBinIDs(1), .StockQty = 15, .PickedQty = 5})
+        Assert.True(DBStructure.clsPutAway.InsertWMS_PutAway(typPutAway, True, _typConnection), Why())
+        Assert.Equal({0D, 10D, 5D}, {BinStock(_lReceiptBinID), BinStock(_lBinIDs(0)), BinStock(_lBinIDs(1))})
+    End Sub
+
+    <Fact>
+    Public Sub ACustomerOrderOfTwoLinesIsPickedFromTwoBinsAndDespatchedThroughTheQueue()
+        For iBin As Integer = 0 To 1
+            Assert.True(DBStructure.clsStockAdjustment.SaveStockAdjustment({New cls_WMS_StockTransaction With {
+                .PrincipalID = _lPrincipalID, .WarehouseID = _lWarehouseID, .ProductID = _lProductID, .BinLocationID = _lBinIDs(iBin), .Qty = 8, .TransactionQty = 8,
+                .TransactionType = StockTransType.STOCKADJUST, .TransactionDate = Now, .DocumentDate = Today, .UserID = Client.Mod_Start.gchlHandler.UserID, .Reference = "Count"}}, _typConnection), Why())
+        Next
+
+        ' The order of two lines, as the customer order screen saves it.
+        Dim typOrder As New cls_CustomerOrder With {.OrderNo = "COQ" & _iWarehouse, .PrincipalID = _lPrincipalID, .WarehouseID = _lWarehouseID, .OrderDate = Today, .DeliveryDate = Today,
+            .DateEntered = Now, .LastUpdated = Now, .DeliveryRequired = YesNoType.No,
+            .OperationalStatusID = DBStructure.clsCustomerOrderPhysicalStatusVariables.GetStatusID(eCustOrdPhysicalStatus.Allocated, _typConnection)}
+        typOrder.CustomerOrderLines.Add(New cls_CustomerOrderLine With {.LineNumber = "1", .ProductID = _lProductID, .QtyOrdered = 5, .SOHQuantity = 5})
+        typOrder.CustomerOrderLines.Add(New cls_CustomerOrderLine With {.LineNumber = "2", .ProductID = _lProductID, .QtyOrdered = 3, .SOHQuantity = 3})
+        With _typConnection.dbcConnector
+            Assert.True(.BeginTransaction())
+            Assert.True(.ExecTransaction(DBStructure.clsCustomerOrder.GetSQL_Insert_CustomerOrder(typOrder, _typConnection)), Why())
+            typOrder.ID = .Identity
+            Assert.True(DBStructure.clsCustomerOrder.UpdateCustomerOrder(typOrder, False, False, _typConnection, Nothing, True), Why())
+            Assert.True(.CommitTransaction())
+        End With
+
+        ' Picked on a handheld, the first line from the first bin and the second from the second, no dispatch bin.
+        Exec("INSERT INTO [ServerCustomerOrderPick] ([CustomerOrderID], [DispatchBinID], [Notes]) VALUES (@ID, 0, '')", New Hashtable From {{"@ID", typOrder.ID}})
+        For iLine As Integer = 0 To 1
+            Dim dQty As Double = typOrder.CustomerOrderLines(iLine).QtyOrdered
+            Exec("INSERT INTO [ServerCustomerOrderPickBatches] ([CustomerOrderID], [CustomerOrderLineID], [ProductID], [SerialBatch], [BinLocationID], [StockBinLocationID], [GradeID], [NotesID], " &
+                 "[QtyOrdered], [QtyPicked], [QtyShipped], [PickedFlag], [CreateSerial], [PackageID], [ScannedFlag], [PickUOMPickedQty], [PickUOMShippedQty], [PickProdAltUOMID]) " &
+                 "VALUES (@ID, @LineID, @ProductID, '', @BinID, @BinID, 0, 0, @Qty, @Qty, @Qty, 1, 0, 0, 1, @Qty, @Qty, 0)",
+                 New Hashtable From {{"@ID", typOrder.ID}, {"@LineID", typOrder.CustomerOrderLines(iLine).ID}, {"@ProductID", _lProductID}, {"@BinID", _lBinIDs(iLine)}, {"@Qty", dQty}})
+        Next
+        Queue(eServerQueueReferenceType.CustomerOrder, typOrder.ID, eServerQueueAction.Pick)
+        Assert.Equal(8D, CDec(Scalar("SELECT SUM([QtyShipped]) FROM [CustomerOrderLine] WHERE [CustomerOrderID] = @ID", New Hashtable From {{"@ID", typOrder.ID}})))
+
+        ' Despatched: each line out of the bin it was picked from, and the order shows it.
+        Queue(eServerQueueReferenceType.CustomerOrder, typOrder.ID, eServerQueueAction.Despatch)
+        Assert.Equal({3D, 5D}, {BinStock(_lBinIDs(0)), BinStock(_lBinIDs(1))})
+        Dim typDespatched As cls_CustomerOrder = DBStructure.clsCustomerOrder.GetCustomerOrder(typOrder.ID, _typConnection)
+        Assert.Equal(DBStructure.clsCustomerOrderPhysicalStatusVariables.GetStatusID(eCustOrdPhysicalStatus.Despatched, _typConnection), typDespatched.OperationalStatusID)
+    End Sub
+
+End Class
