@@ -246,4 +246,34 @@ Public Class WarehouseJobTests
         Assert.Contains("no warehouse pricing code SR", gchlHandler.GetMessageHistory())
     End Sub
 
+    <Fact>
+    Public Sub AnAllocatedCustomerOrderIsCancelledAndItsStockFreed()
+        Assert.True(Adjust(10))
+        Dim typOrder As New cls_CustomerOrder With {.OrderNo = "CO3", .CustomerID = _lDebtorID, .PrincipalID = _lPrincipalID, .WarehouseID = _lWarehouseID,
+            .OrderDate = Today, .DeliveryDate = Today, .DateEntered = Now, .LastUpdated = Now, .DeliveryRequired = YesNoType.No,
+            .OperationalStatusID = DBStructure.clsCustomerOrderPhysicalStatusVariables.GetStatusID(eCustOrdPhysicalStatus.Allocated, gtypConnection)}
+        typOrder.CustomerOrderLines.Add(New cls_CustomerOrderLine With {.LineNumber = "1", .ProductID = _lProductID, .QtyOrdered = 4, .SOHQuantity = 4, .QtyShipped = 4})
+        ' Saved and allocated: four of the bin's stock committed and reserved for it.
+        With gtypConnection.dbcConnector
+            Assert.True(.BeginTransaction())
+            Assert.True(.ExecTransaction(DBStructure.clsCustomerOrder.GetSQL_Insert_CustomerOrder(typOrder, gtypConnection)), Why())
+            typOrder.ID = .Identity
+            Assert.True(DBStructure.clsCustomerOrder.UpdateCustomerOrder(typOrder, False, False, gtypConnection, Nothing, True), Why())
+            Assert.True(DBStructure.clsCustomerOrderBatchDetail.SaveCustomerOrderBatchDetais(New List(Of cls_CustomerOrderBatchDetail) From {New cls_CustomerOrderBatchDetail With {
+                .CustomerOrderID = typOrder.ID, .CustomerOrderLineID = typOrder.CustomerOrderLines(0).ID, .ProductID = _lProductID,
+                .ProdWHBatchBinID = CLng(Scalar("SELECT [ID] FROM [WMS_ProdWHBatchBin]")), .SerialBatchID = CLng(Scalar("SELECT [ID] FROM [WMS_ProdWHBatch]")),
+                .QtyOrdered = 4, .SOHQtyOrdered = 4, .QtyShipped = 4, .SOHQtyShipped = 4}}, gtypConnection), Why())
+            Assert.True(.ExecTransaction(DBStructure.clsCustomerOrderLine.GetSQL_ReApplyCommittments(typOrder.ID, gtypConnection, True, False, 0)), Why())
+            Assert.True(.CommitTransaction())
+        End With
+        Assert.Equal({4D, 4D}, {CDec(Scalar("SELECT [ReservedQty] FROM [WMS_ProdWHBatchBin]")), CDec(Scalar("SELECT [CommittedQty] FROM [WMS_ProdWHBatch]"))})
+
+        ' Cancelled: the order shows it and its stock is free again.
+        Assert.True(DBStructure.clsCustomerOrder.CancelCustomerOrder(typOrder.ID, gtypConnection), Why())
+        Assert.Equal(DBStructure.clsCustomerOrderPhysicalStatusVariables.GetStatusID(eCustOrdPhysicalStatus.Cancelled, gtypConnection),
+                     DBStructure.clsCustomerOrder.GetCustomerOrder(typOrder.ID, gtypConnection).OperationalStatusID)
+        Assert.Equal({0D, 0D}, {CDec(Scalar("SELECT [ReservedQty] FROM [WMS_ProdWHBatchBin]")), CDec(Scalar("SELECT [CommittedQty] FROM [WMS_ProdWHBatch]"))})
+        Assert.Equal({10D, 10D, 10D}, Stock())
+    End Sub
+
 End Class
