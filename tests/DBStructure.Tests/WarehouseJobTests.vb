@@ -276,4 +276,16 @@ Public Class WarehouseJobTests
         Assert.Equal({10D, 10D, 10D}, Stock())
     End Sub
 
+    <Fact>
+    Public Sub APutAwayOfTheReceiptBinIsFilledWithItsStockAndSuggestedBins()
+        Assert.True(Adjust(15))
+        Dim lBin2 As Long = NewBin("A-02")
+        Dim typPutAway As New cls_WMS_PutAway With {.PutAwayDate = Today, .WarehouseID = _lWarehouseID, .BinLocationID = _lBinID, .PrincipalID = _lPrincipalID, .SystemType = e_SystemType.WMS}
+        Assert.True(DBStructure.clsPutAway.PopulateSuggestedBins(typPutAway, gtypConnection), Why())
+        Assert.Equal("BOLT:15", String.Join(";", typPutAway.Lines.Select(Function(typLine) CStr(Scalar("SELECT [Code] FROM [Product] WHERE [ID] = " & typLine.ProductID)) & ":" & typLine.StockQty)))
+        ' All of it to the other bin, the only one it can go to.
+        Assert.Equal(lBin2 & ":15", String.Join(";", typPutAway.BatchBins.Select(Function(typBin) typBin.BinLocationID & ":" & typBin.PickedQty)))
+        Assert.Equal("", gchlHandler.GetMessageHistory())
+    End Sub
+
 End Class
