@@ -205,12 +205,14 @@ Public Class WarehouseJobTests
     Public Sub AStocktakeIsCountedAndSummarised()
         Assert.True(Adjust(12))
         Dim lBatchBinID As Long = CLng(Scalar("SELECT [ID] FROM [WMS_ProdWHBatchBin]"))
-        ' The stocktake's line of the bin, as the stocktake screen creates it.
-        Assert.True(DBStructure.clsStocktakeLine.InsertStocktakeLine(New cls_StocktakeLine With {.StocktakeID = 1, .WHBatchBinID = lBatchBinID, .WarehouseID = _lWarehouseID,
+        ' The stocktake of the warehouse and its line of the bin, as the stocktake screen creates them.
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [Stocktake] ([WarehouseID], [Description], [DateCreated]) VALUES (@WarehouseID, 'Count', GETDATE())", New Hashtable From {{"@WarehouseID", _lWarehouseID}}))
+        Dim lStocktakeID As Long = gtypConnection.dbcConnector.Identity
+        Assert.True(DBStructure.clsStocktakeLine.InsertStocktakeLine(New cls_StocktakeLine With {.StocktakeID = lStocktakeID, .WHBatchBinID = lBatchBinID, .WarehouseID = _lWarehouseID,
             .PrincipalID = _lPrincipalID, .BinLocationID = _lBinID, .ProductID = _lProductID, .SOHQty = 12, .PageNo = 1, .LineNo = 1}, gtypConnection), Why())
 
         ' Counted twice on the count screen, then summarised.
-        Dim dtvLines As DataView = DBStructure.clsStocktakeLine.GetStocktakeLines(1, False, gtypConnection)
+        Dim dtvLines As DataView = DBStructure.clsStocktakeLine.GetStocktakeLines(lStocktakeID, False, gtypConnection)
         Assert.Equal("BOLT", Assert.Single(dtvLines.Cast(Of DataRowView)).Item("ProductCode").ToString)
         Dim typLines() As cls_StocktakeLine = {DBStructure.clsStocktakeLine.Populate_StocktakeLine(dtvLines, gtypConnection)}
         typLines(0).CountLines.Add(New cls_StocktakeLineCount With {.CountQty = 7, .EnteredQty = 7, .EnteredByID = gchlHandler.UserID, .EnteredDate = Now})
@@ -218,10 +220,10 @@ Public Class WarehouseJobTests
         With gtypConnection.dbcConnector
             Assert.True(.BeginTransaction(), Why())
             Assert.True(DBStructure.clsStocktakeLineCount.SaveCountLines(typLines, 0, gtypConnection), Why())
-            Assert.True(DBStructure.clsStocktakeLineCount.SummariseCountLines(New cls_Stocktake With {.ID = 1}, gtypConnection), Why())
+            Assert.True(DBStructure.clsStocktakeLineCount.SummariseCountLines(New cls_Stocktake With {.ID = lStocktakeID}, gtypConnection), Why())
             Assert.True(.CommitTransaction(), Why())
         End With
-        Assert.Equal(11D, CDec(DBStructure.clsStocktakeLine.GetStocktakeLines(1, False, gtypConnection)(0)("CountQty")))
+        Assert.Equal(11D, CDec(DBStructure.clsStocktakeLine.GetStocktakeLines(lStocktakeID, False, gtypConnection)(0)("CountQty")))
         Assert.Equal("", gchlHandler.GetMessageHistory())
     End Sub
 
