@@ -286,12 +286,12 @@ Public Class clsStockOrderPrePlanning
 
             ' check for errors
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsData)
-                Case TrueFalseErrorType.False
+                Case TrueFalseErrorType.Error
 
                     ' An error occurred
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
 
-                ' Includes the no-rows result, so an empty view is still returned for binding.
+                ' Rows or none: an empty view is still returned for binding.
                 Case Else
 
                     gcmlFunction.SetDefault(dtsData, "")

@@ -169,11 +169,14 @@ Public Class WarehouseJobTests
         typStockOrder.Reference = "Two lines"
         typStockOrder.StockOrderLines = {New cls_StockOrderLine With {.LineNumber = "1", .ProductID = _lProductID, .QtyOrdered = 10, .SOHQtyOrdered = 10},
                                          New cls_StockOrderLine With {.LineNumber = "2", .ProductID = _lProductID, .QtyOrdered = 5, .SOHQtyOrdered = 5}}
-        Assert.True(DBStructure.clsStockOrder.UpdateStockOrder(typStockOrder, False, gtypConnection, Nothing))
+        ' The first line's ten planned into the bin before they arrive.
+        typStockOrder.StockOrderLines(0).PrePlanningLines.Add(New cls_StockOrderPrePlanning With {.BinLocationID = _lBinID, .Qty = 10})
+        Assert.True(DBStructure.clsStockOrder.UpdateStockOrder(typStockOrder, False, gtypConnection, Nothing), Why())
 
         Dim lstOrders As List(Of cls_StockOrder) = DBStructure.clsStockOrder.GetStockOrderList(" WHERE [StockOrder].[OrderNo] = 'SO1' ", gtypConnection)
         Assert.Equal("Two lines", Assert.Single(lstOrders).Reference)
         Assert.Equal({10.0, 5.0}, lstOrders(0).StockOrderLines.Select(Function(typLine) typLine.QtyOrdered).ToArray)
+        Assert.Equal(_lBinID & ":10", String.Join(";", lstOrders(0).StockOrderLines(0).PrePlanningLines.Select(Function(typPlan) typPlan.BinLocationID & ":" & typPlan.Qty)))
         Assert.Equal("", gchlHandler.GetMessageHistory())
     End Sub
 
