@@ -8252,6 +8252,24 @@ INSERT INTO [SQL_Statements] ([Name], [SQL_Statement], [Order_By]) VALUES ('grdS
  'SELECT [StockOrderPrePlanning].[ID], [StockOrderPrePlanning].[StockOrderLineID], [StockOrderPrePlanning].[BinLocationID], [WMS_BinLocation].[Code] AS [BinLocationCode],
  [StockOrderPrePlanning].[Qty] AS [QtyPreBooked] FROM [StockOrderPrePlanning] INNER JOIN [StockOrderLine] ON [StockOrderLine].[ID] = [StockOrderPrePlanning].[StockOrderLineID]
  LEFT JOIN [WMS_BinLocation] ON [WMS_BinLocation].[ID] = [StockOrderPrePlanning].[BinLocationID] WHERE [StockOrderLine].[StockOrderID] = %StockOrderID% ORDER BY [StockOrderPrePlanning].[ID] ', '')
+-- A batch of a product in a warehouse (clsProductWarehouseBatch.GetDetails adds "WHERE ProdWHBatchID = ...").
+INSERT INTO [SQL_Statements] ([Name], [SQL_Statement], [Order_By]) VALUES ('dtlProductWarehouseBatch',
+ 'SELECT * FROM (SELECT [WMS_ProdWHBatch].[ID] AS [ProdWHBatchID], [WMS_ProdWHBatch].[PrincipalID], [WMS_ProdWHBatch].[WarehouseID], [WMS_ProdWHBatch].[ProductID],
+ [Product].[Code] AS [ProductCode], [Product].[LongDescription] AS [ProductDescription], [WMS_ProdWHBatch].[Serial_Batch], [WMS_ProdWHBatch].[GradeID],
+ [WMS_ProdWHBatch].[UseByDate], [WMS_ProdWHBatch].[MfgDate], [WMS_ProdWHBatch].[SOHQty], [WMS_ProdWHBatch].[CommittedQty]
+ FROM [WMS_ProdWHBatch] INNER JOIN [Product] ON [Product].[ID] = [WMS_ProdWHBatch].[ProductID]) AS [ProductWarehouseBatch] ', '')
+-- The products of the orders to pick (%CustomerOrderIDs%) that their warehouse has too little free
+-- stock of (clsCustomerOrderBulkSlip.FindInsufficientStock).
+INSERT INTO [SQL_Statements] ([Name], [SQL_Statement], [Order_By]) VALUES ('grdCustmerOrderPickPrompt',
+ 'SELECT [Ordered].[WarehouseID], [Ordered].[PrincipalID], [Ordered].[ProductID], [Product].[Code] AS [ProductCode], [Product].[ShortDescription] AS [ProductDesc],
+ [Ordered].[QtyOrdered], ISNULL([Stock].[FreeQty], 0) AS [QtyAvailable]
+ FROM (SELECT [CustomerOrder].[WarehouseID], [CustomerOrder].[PrincipalID], [CustomerOrderLine].[ProductID], SUM([CustomerOrderLine].[SOHQuantity]) AS [QtyOrdered]
+       FROM [CustomerOrderLine] INNER JOIN [CustomerOrder] ON [CustomerOrder].[ID] = [CustomerOrderLine].[CustomerOrderID]
+       WHERE [CustomerOrder].[ID] IN (%CustomerOrderIDs%) GROUP BY [CustomerOrder].[WarehouseID], [CustomerOrder].[PrincipalID], [CustomerOrderLine].[ProductID]) AS [Ordered]
+ INNER JOIN [Product] ON [Product].[ID] = [Ordered].[ProductID]
+ LEFT JOIN (SELECT [WarehouseID], [PrincipalID], [ProductID], SUM([SOHQty] - [CommittedQty]) AS [FreeQty] FROM [WMS_ProdWHBatch] GROUP BY [WarehouseID], [PrincipalID], [ProductID]) AS [Stock]
+ ON [Stock].[WarehouseID] = [Ordered].[WarehouseID] AND [Stock].[PrincipalID] = [Ordered].[PrincipalID] AND [Stock].[ProductID] = [Ordered].[ProductID]
+ WHERE [Ordered].[QtyOrdered] > ISNULL([Stock].[FreeQty], 0) ', '')
 GO
 
 -- Finance: invoices, journals, GL
