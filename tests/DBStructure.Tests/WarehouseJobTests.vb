@@ -245,6 +245,40 @@ Public Class WarehouseJobTests
     End Sub
 
     <Fact>
+    Public Sub AnOrderPickedToADespatchBinIsDespatchedOutOfThatBin()
+        Dim lBin2 As Long = NewBin("A-02"), lDespatchBin As Long = NewBin("DESP")
+        Assert.True(Adjust(6))
+        Assert.True(Adjust(4, lBin2))
+        Dim typOrder As New cls_CustomerOrder With {.OrderNo = "CO4", .CustomerID = _lDebtorID, .PrincipalID = _lPrincipalID, .WarehouseID = _lWarehouseID,
+            .OrderDate = Today, .DeliveryDate = Today, .DateEntered = Now, .LastUpdated = Now, .DeliveryRequired = YesNoType.No}
+        typOrder.CustomerOrderLines.Add(New cls_CustomerOrderLine With {.LineNumber = "1", .ProductID = _lProductID, .QtyOrdered = 5, .SOHQuantity = 5})
+        typOrder.CustomerOrderLines.Add(New cls_CustomerOrderLine With {.LineNumber = "2", .ProductID = _lProductID, .QtyOrdered = 3, .SOHQuantity = 3})
+        With gtypConnection.dbcConnector
+            Assert.True(.BeginTransaction())
+            Assert.True(.ExecTransaction(DBStructure.clsCustomerOrder.GetSQL_Insert_CustomerOrder(typOrder, gtypConnection)), Why())
+            typOrder.ID = .Identity
+            Assert.True(DBStructure.clsCustomerOrder.UpdateCustomerOrder(typOrder, False, False, gtypConnection, Nothing, True), Why())
+            Assert.True(.CommitTransaction())
+
+            ' Picked on a handheld from the two bins into the despatch bin, then despatched, each by the server's queue.
+            Assert.True(.ExecSQL("INSERT INTO [ServerCustomerOrderPick] ([CustomerOrderID], [DispatchBinID], [Notes]) VALUES (@ID, @DespatchBinID, '')", New Hashtable From {{"@ID", typOrder.ID}, {"@DespatchBinID", lDespatchBin}}))
+            For Each typPick In {(typOrder.CustomerOrderLines(0), _lBinID), (typOrder.CustomerOrderLines(1), lBin2)}
+                Assert.True(.ExecSQL("INSERT INTO [ServerCustomerOrderPickBatches] ([CustomerOrderID], [CustomerOrderLineID], [ProductID], [SerialBatch], [BinLocationID], [StockBinLocationID], " &
+                                     "[QtyOrdered], [QtyPicked], [QtyShipped], [PickedFlag], [ScannedFlag], [PickUOMPickedQty], [PickUOMShippedQty]) VALUES (@ID, @LineID, @ProductID, '', @BinID, @BinID, @Qty, @Qty, @Qty, 1, 1, @Qty, @Qty)",
+                                     New Hashtable From {{"@ID", typOrder.ID}, {"@LineID", typPick.Item1.ID}, {"@ProductID", _lProductID}, {"@BinID", typPick.Item2}, {"@Qty", typPick.Item1.QtyOrdered}}))
+            Next
+            For Each eAction As eServerQueueAction In {eServerQueueAction.Pick, eServerQueueAction.Despatch}
+                Assert.True(.ExecSQL("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [UserID]) VALUES (@Type, @ID, @Action, GETDATE(), @UserID)",
+                                     New Hashtable From {{"@Type", CInt(eServerQueueReferenceType.CustomerOrder)}, {"@ID", typOrder.ID}, {"@Action", CInt(eAction)}, {"@UserID", gchlHandler.UserID}}))
+                DBStructure.clsServerQueue.ProcessQueue(gtypConnection, Nothing, True)
+                Assert.Equal(0L, CLng(Scalar("SELECT COUNT(*) FROM [ServerQueue]")))
+            Next
+        End With
+        Assert.Equal({1D, 1D, 0D}, {BinStock(_lBinID), BinStock(lBin2), BinStock(lDespatchBin)})
+        Assert.Equal("", gchlHandler.GetMessageHistory())
+    End Sub
+
+    <Fact>
     Public Sub ACustomerOrderIsNotRepricedWithoutAWarehousePricingCode_AndSaysWhy()
         Dim typOrder As New cls_CustomerOrder With {.OrderNo = "CO2", .CustomerID = _lDebtorID, .PrincipalID = _lPrincipalID, .WarehouseID = _lWarehouseID, .OrderDate = Today}
         Assert.False(New DBStructure.CustomerOrder(gtypConnection).Calculate(typOrder))
