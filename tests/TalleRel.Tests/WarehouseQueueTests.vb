@@ -72,7 +72,9 @@ Public Class WarehouseQueueTests
         Assert.True(New clsServer().ProcessTalleRelTasks())
         Dim sEntry As String = "SELECT * FROM [ServerQueue] WHERE [ReferenceTypeEnum] = " & CInt(eType) & " AND [ReferenceID] = " & lReferenceID
         Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount(sEntry) = 0 OrElse ServerTests.RowCount(sEntry & " AND [NumberAttempts] > 0") > 0))
+        ' An entry left (its error kept) goes, so that the other server tests find the queue empty.
         Dim dtEntry As DataTable = _typConnection.dbcConnector.GetDataSet(sEntry).Tables(0)
+        Exec("DELETE FROM [ServerQueue] WHERE [ReferenceTypeEnum] = @Type AND [ReferenceID] = @ID", New Hashtable From {{"@Type", CInt(eType)}, {"@ID", lReferenceID}})
         Assert.True(dtEntry.Rows.Count = 0, String.Concat(dtEntry.Rows.Cast(Of DataRow).Select(Function(row) row("LastError").ToString)))
     End Sub
 
