@@ -8270,6 +8270,17 @@ INSERT INTO [SQL_Statements] ([Name], [SQL_Statement], [Order_By]) VALUES ('grdC
  LEFT JOIN (SELECT [WarehouseID], [PrincipalID], [ProductID], SUM([SOHQty] - [CommittedQty]) AS [FreeQty] FROM [WMS_ProdWHBatch] GROUP BY [WarehouseID], [PrincipalID], [ProductID]) AS [Stock]
  ON [Stock].[WarehouseID] = [Ordered].[WarehouseID] AND [Stock].[PrincipalID] = [Ordered].[PrincipalID] AND [Stock].[ProductID] = [Ordered].[ProductID]
  WHERE [Ordered].[QtyOrdered] > ISNULL([Stock].[FreeQty], 0) ', '')
+-- The pick faces of products below their minimum (clsPickFaceReplenishment; it adds " WHERE 1 = 1 AND ..."):
+-- the stock in the pick bin (SOHQty), what orders hold committed (QtyOrdered, PickQty), and what
+-- brings the face to its minimum, or to its maximum with %ReplenishToMax% 1 (RequiredQty).
+INSERT INTO [SQL_Statements] ([Name], [SQL_Statement], [Order_By]) VALUES ('TaskActions_PickFaceReplenishListing',
+ 'SELECT * FROM (SELECT [Face].*, CASE WHEN %ReplenishToMax% = 1 THEN [Face].[MaxQuantity] ELSE [Face].[MinQuantity] END - [Face].[SOHQty] AS [RequiredQty]
+ FROM (SELECT [PF].[ID], [PWH].[PrincipalID], [PWH].[ProductID], [Product].[Code] AS [ProductCode], [PWH].[WarehouseID], [PF].[BinLocationID], [PF].[MinQuantity], [PF].[MaxQuantity],
+       ISNULL((SELECT SUM([Bin].[SOHQty]) FROM [WMS_ProdWHBatchBin] AS [Bin] WHERE [Bin].[PrincipalID] = [PWH].[PrincipalID] AND [Bin].[ProductID] = [PWH].[ProductID]
+               AND [Bin].[WarehouseID] = [PWH].[WarehouseID] AND [Bin].[BinLocationID] = [PF].[BinLocationID]), 0) AS [SOHQty],
+       [PWH].[CommittedQty] AS [QtyOrdered], [PWH].[CommittedQty] AS [PickQty]
+       FROM [WMS_ProdWHPickFace] AS [PF] INNER JOIN [WMS_ProdWH] AS [PWH] ON [PWH].[ID] = [PF].[ProductWarehouseID] INNER JOIN [Product] ON [Product].[ID] = [PWH].[ProductID]
+       WHERE [PF].[Active] = 1) AS [Face] WHERE [Face].[SOHQty] < [Face].[MinQuantity]) AS [Replenish] ', '')
 GO
 
 -- Finance: invoices, journals, GL
