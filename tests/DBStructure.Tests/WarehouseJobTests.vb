@@ -3,9 +3,11 @@ Imports LANTAVIA.Entities
 Imports LANTAVIA.Enums
 
 ''' <summary>
-''' Warehouse (job 25): a product's stock in a bin, put in by a stock adjustment and taken out by the
-''' despatch of a picked customer order that the server's queue runs, each test on a stand-in
-''' database of its own (WarehouseJobTestN) with the seed user logged in.
+''' Warehouse (job 25) from the client's start: a warehouse and its bins, a product's stock in a bin
+''' put in by a stock adjustment and taken out by the despatch of a picked customer order that the
+''' server's queue runs, stock orders, put-away, stocktake, and customer orders cancelled and
+''' repriced; each test on a stand-in database of its own (WarehouseJobTestN) with the seed user
+''' logged in.
 ''' </summary>
 Public Class WarehouseJobTests
 
