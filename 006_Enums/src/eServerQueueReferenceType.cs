@@ -20,6 +20,6 @@ public enum eServerQueueReferenceType
 	// Names the callers use for the members above.
 	SalesOrderBulkSlip = SalesOrderBulkPickSlip, StockMovement = StockMovementJob,
 	ConsignmentID = Consignment,
-	// Members the callers use that the list above did not hold.
-	Receipt = 11
+	// A stock order's entry is its receipt (the queue receipts it, and reprices it as a stock order).
+	Receipt = StockOrder
 }
