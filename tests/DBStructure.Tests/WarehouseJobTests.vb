@@ -292,7 +292,8 @@ Public Class WarehouseJobTests
         Assert.True(Adjust(10))
         Dim typOrder As New cls_CustomerOrder With {.OrderNo = "CO3", .CustomerID = _lDebtorID, .PrincipalID = _lPrincipalID, .WarehouseID = _lWarehouseID,
             .OrderDate = Today, .DeliveryDate = Today, .DateEntered = Now, .LastUpdated = Now, .DeliveryRequired = YesNoType.No,
-            .OperationalStatusID = DBStructure.clsCustomerOrderPhysicalStatusVariables.GetStatusID(eCustOrdPhysicalStatus.Allocated, gtypConnection)}
+            .OperationalStatusID = DBStructure.clsCustomerOrderPhysicalStatusVariables.GetStatusID(eCustOrdPhysicalStatus.Allocated, gtypConnection),
+            .FinancialStatusID = DBStructure.clsParamVar.GetID(gtypConnection, "CUSTOMER_ORDER_FINANCIAL_STATUS", eCustOrdFinancialStatus.Entered, ReturnTypes.NumField1, False)}
         typOrder.CustomerOrderLines.Add(New cls_CustomerOrderLine With {.LineNumber = "1", .ProductID = _lProductID, .QtyOrdered = 4, .SOHQuantity = 4, .QtyShipped = 4})
         ' Saved and allocated: four of the bin's stock committed and reserved for it.
         With gtypConnection.dbcConnector
