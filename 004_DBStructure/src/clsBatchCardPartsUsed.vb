@@ -9,7 +9,7 @@ Imports LANTAVIA.Enums
 Public Class clsBatchCardPartsUsed
 
     Private Const WHERE_SAME_PART As String = " WHERE [BatchCardID] = @BatchCardID AND [ProductID] = @ProductID AND [SerialBatch] = @SerialBatch AND [GradeID] = @GradeID " &
-                                              " AND [UseByDate] = @UseByDate AND [MfgDate] = @MfgDate AND [MixName] = @MixName AND [IssueNo] = @IssueNo "
+                                              " AND ISNULL([UseByDate], 0) = ISNULL(@UseByDate, 0) AND ISNULL([MfgDate], 0) = ISNULL(@MfgDate, 0) AND [MixName] = @MixName AND [IssueNo] = @IssueNo "
 
     ''' <summary>
     ''' The parts picked for one batch card: every column of the table.
@@ -52,10 +52,10 @@ Public Class clsBatchCardPartsUsed
             With typPart
                 sSQL = GetSQL_Declare(typPart, typConnection)
                 sSQL &= " IF EXISTS (SELECT [ID] FROM [VALLATRO_BatchCardPartsUsed] " & WHERE_SAME_PART & ") " & vbNewLine
-                sSQL &= "    UPDATE [VALLATRO_BatchCardPartsUsed] SET [PickedQty] = [PickedQty] + " & CStr(.PickedQty) & ", [UsedQty] = [UsedQty] + " & CStr(.UsedQty) & ", [UOMID] = " & .UOMID & WHERE_SAME_PART & vbNewLine
+                sSQL &= "    UPDATE [VALLATRO_BatchCardPartsUsed] SET [PickedQty] = [PickedQty] + " & .PickedQty.ToString(Globalization.CultureInfo.InvariantCulture) & ", [UsedQty] = [UsedQty] + " & .UsedQty.ToString(Globalization.CultureInfo.InvariantCulture) & ", [UOMID] = " & .UOMID & WHERE_SAME_PART & vbNewLine
                 sSQL &= " ELSE " & vbNewLine
                 sSQL &= "    INSERT INTO [VALLATRO_BatchCardPartsUsed] ([BatchCardID], [ProductID], [GradeID], [UOMID], [UseByDate], [MfgDate], [UsedQty], [PickedQty], [SerialBatch], [IssueNo], [MixName]) "
-                sSQL &= "    VALUES (@BatchCardID, @ProductID, @GradeID, " & .UOMID & ", @UseByDate, @MfgDate, " & CStr(.UsedQty) & ", " & CStr(.PickedQty) & ", @SerialBatch, @IssueNo, @MixName) " & vbNewLine
+                sSQL &= "    VALUES (@BatchCardID, @ProductID, @GradeID, " & .UOMID & ", @UseByDate, @MfgDate, " & .UsedQty.ToString(Globalization.CultureInfo.InvariantCulture) & ", " & .PickedQty.ToString(Globalization.CultureInfo.InvariantCulture) & ", @SerialBatch, @IssueNo, @MixName) " & vbNewLine
             End With
         Catch ex As Exception
             sSQL = ""

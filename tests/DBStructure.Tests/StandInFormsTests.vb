@@ -21,6 +21,8 @@ Public Class StandInFormsTests
         Assert.True(New IniFile.Processor(New CentralHandlerLibrary.Handler("Test", True, 0, False, "", "")).WriteIniFile(typServerInfo))
         Assert.True(Mod_Start.Initialise())
         gchlHandler.SuppressMessages = True
+        ' A new database, as a program started on it: no list rows kept from another.
+        DBStructure.clsParamVar.Reset(gtypConnection)
     End Sub
 
     Private Shared Function Insert(ByVal sSQL As String, ByVal htValues As Hashtable) As Long
@@ -187,6 +189,248 @@ Public Class StandInFormsTests
         Assert.Equal(4D, CDec(fnScalar("SELECT [CommittedQty] FROM [WMS_ProdWHBatch]")))
         Assert.Equal(1, CInt(fnScalar("SELECT [WasPicked] FROM [CustomerOrder]")))
         Assert.Equal(4D, CDec(fnScalar("SELECT SUM([SOHQtyShipped]) FROM [CustomerOrderBatchDetail]")))
+    End Sub
+
+    <Fact>
+    Public Sub PalletQueue_InsertsWithoutAColumnList_IntoATableWithAnIdentity_ThenUpdatesThatRow()
+        ' A handheld's pallet count for consignment 5, then a correction of it.
+        Dim sQueue As String = "INSERT INTO [PDA_ConsignmentPalletQueue] ([PDAUID], [ConsignmentID], [PalletCompanyID], [QtyIn], [QtyOut], [PalletTransferNo], [QtyExchange], [LastUserID]) " &
+                               "VALUES (@PDAUID, 5, 2, @QtyIn, 1, 'T1', 0, 0)"
+        Dim fnPallets As Func(Of String) = Function() String.Join(";", gtypConnection.dbcConnector.GetDataSet("SELECT [ID], [ConsignmentID], [PalletCompanyID], [QtyIn], [QtyOut], [PalletTransferNo] FROM [TMS_ConsignmentPallet]").Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(o) If(TypeOf o Is String, o, CDec(o))))))
+        Dim typPallets As New DBStructure.clsTMS_ConsignmentPallet
+        Insert(sQueue, New Hashtable From {{"@PDAUID", "P1"}, {"@QtyIn", 3}})
+        typPallets.ProcessPDAConsignmentPalletQueue(gtypConnection)
+        Assert.Equal("1 5 2 3 1 T1", fnPallets())
+        Insert(sQueue, New Hashtable From {{"@PDAUID", "P2"}, {"@QtyIn", 4}})
+        typPallets.ProcessPDAConsignmentPalletQueue(gtypConnection)
+        Assert.Equal("1 5 2 4 1 T1", fnPallets())
+        Assert.Equal(0, gtypConnection.dbcConnector.GetDataSet("SELECT [ID] FROM [PDA_ConsignmentPalletQueue]").Tables(0).Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub JournalFromDistribution_NumbersItsLinesRowByRow_ThroughAVariableInTheUpdate()
+        ' A journal's distribution: two amounts on account 11, one on account 12.
+        Dim lHeaderID As Long = Insert("INSERT INTO [FMS_JournalHeader] ([JournalDescription]) VALUES ('Depreciation')", Nothing)
+        For Each oRow As Object() In {New Object() {11, 5}, New Object() {12, -7}, New Object() {11, 2}}
+            Insert("INSERT INTO [FMS_DistributionDetail] ([JournalHeaderID], [GL_AccountID], [GL_LocationID], [Amount], [ExchangeRate]) VALUES (@Header, @Account, 1, @Amount, 1)",
+                   New Hashtable From {{"@Header", lHeaderID}, {"@Account", oRow(0)}, {"@Amount", oRow(1)}})
+        Next
+        Assert.True(gtypConnection.dbcConnector.ExecSQL(DBStructure.clsJournalDetail.GetSQL_SaveJournalDetailFromDistribution(lHeaderID, gtypConnection)), "" & gtypConnection.dbcConnector.GetErrorException?.Message)
+        Dim dtsLines As DataSet = gtypConnection.dbcConnector.GetDataSet("SELECT [JD].[JournalLineNo], [JD].[GL_AccountID], [JD].[Amount], (SELECT COUNT(*) FROM [FMS_DistributionDetail] AS [DD] WHERE [DD].[JournalLineID] = [JD].[ID]) FROM [FMS_JournalDetail] AS [JD] ORDER BY [JD].[GL_AccountID]")
+        Assert.Equal({"1 11 7 2", "2 12 -7 1"}, dtsLines.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(o) CDec(o)))))
+    End Sub
+
+    <Fact>
+    Public Sub SyncConfig_TakesTheServersTime_ChecksItsColumnsInTheCatalog_AndItsProcessesGetAGuidEach()
+        Dim typConfig As New DBStructure.cls_SyncConfig With {.FullClassName = "Param.SYNC_DIRECTION", .GUID = Guid.NewGuid(), .LastPostSyncID = 0, .LastGetSyncID = 0,
+                                                              .SyncColumns = New List(Of String) From {"Code", "Description", "Colour"}}
+        Assert.True(DBStructure.clsSyncConfig.InsertSyncConfig(typConfig, gtypConnection), gchlHandler.GetMessageHistory())
+        Dim dteSaved As Date = CDate(gtypConnection.dbcConnector.GetDataSet("SELECT [UpdateDateTimeOffset] FROM [SyncConfig]").Tables(0).Rows(0)(0))
+        Assert.True(Math.Abs((dteSaved - Now).TotalMinutes) < 1, dteSaved.ToString)
+
+        ' The Param table has a code and a description, but no colour.
+        Dim typResult = New DBStructure.clsSync().CheckSQLColumnsExists(gtypConnection, typConfig)
+        Assert.False(typResult.IsSuccessful)
+        Assert.Equal("DB table : Param does not have a column named : Colour" & vbCrLf, typResult.Message)
+        Assert.True(DBStructure.clsMELNEREX_View.ViewExists_InDB("StockOrderBatch", gtypConnection))
+        Assert.False(DBStructure.clsMELNEREX_View.ViewExists_InDB("Param", gtypConnection))
+
+        For iSequence As Integer = 1 To 2
+            Assert.True(DBStructure.clsSyncConfigProcess.InsertSyncConfigProcess(New DBStructure.cls_SyncConfigProcess With {.SyncConfigId = typConfig.ID, .SequenceNo = iSequence, .FullMethodName = "DBStructure.clsSync.CheckSQLColumnsExists"}, gtypConnection))
+        Next
+        Dim lstGuids As List(Of Guid) = gtypConnection.dbcConnector.GetDataSet("SELECT [GUID] FROM [SyncConfigProcess]").Tables(0).Rows.Cast(Of DataRow).Select(Function(r) Guid.Parse(r(0).ToString)).ToList
+        Assert.Equal(2, lstGuids.Distinct.Count)
+    End Sub
+
+    <Fact>
+    Public Sub StockOrderBookedOnAHandheld_IsMadeWithItsLine_AndItsStockPutOnOrder()
+        Assert.True(gsecSecurity.Login("admin", "admin", False))
+        Dim lPrincipalID As Long = Insert("INSERT INTO [WMS_Principal] ([CustomerID]) VALUES (0)", Nothing)
+        Dim lWarehouseID As Long = Insert("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES ('WH1', 'WH1')", Nothing)
+        Dim lBinID As Long = Insert("INSERT INTO [WMS_BinLocation] ([Code], [Description], [WarehouseID]) VALUES ('R-01', 'R-01', @WarehouseID)", New Hashtable From {{"@WarehouseID", lWarehouseID}})
+        Dim lProductID As Long = Insert("INSERT INTO [Product] ([Code], [ShortDescription], [LongDescription]) VALUES ('NUT', 'NUT', 'NUT')", Nothing)
+        Assert.True(DBStructure.clsProductWarehouse.InsertWMS_ProdWH(gtypConnection, New cls_WMS_ProdWH With {.ProductID = lProductID, .WarehouseID = lWarehouseID, .PrincipalID = lPrincipalID, .Active = YesNoType.Yes}))
+
+        ' A new order booked on a handheld (its own number 9001): ten of a batch expected in the receipt bin, none received yet.
+        Dim htValues As New Hashtable From {{"@PrincipalID", lPrincipalID}, {"@WarehouseID", lWarehouseID}, {"@ProductID", lProductID}, {"@BinID", lBinID},
+                                            {"@Type", CInt(eServerQueueReferenceType.Receipt)}, {"@Action", CInt(eServerQueueAction.ReceiptNew)}, {"@UserID", gchlHandler.UserID}}
+        Insert("INSERT INTO [ServerStockOrderReceipt] ([StockOrderID], [PrincipalID], [WarehouseID], [IsNew], [Reference], [CustomerReference], [Instructions], [DeliveryDocketNo]) " &
+               "VALUES (9001, @PrincipalID, @WarehouseID, 1, 'Booked', '', '', '')", htValues)
+        Insert("INSERT INTO [ServerStockOrderReceiptBatches] ([StockOrderID], [StockOrderLineID], [ProductID], [SerialBatch], [QtyOrdered], [QtyReceived], [BinLocationID], [ScannedFlag]) " &
+               "VALUES (9001, 0, @ProductID, 'B1', 10, 0, @BinID, 1)", htValues)
+        Insert("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [UserID]) VALUES (@Type, 9001, @Action, GETDATE(), @UserID)", htValues)
+        DBStructure.clsServerQueue.ProcessQueue(gtypConnection, Nothing, True)
+
+        Dim fnRows As Func(Of String, String()) = Function(sSQL) gtypConnection.dbcConnector.GetDataSet(sSQL).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(o) If(TypeOf o Is String, o, CDec(o))))).ToArray
+        Assert.Equal(New String() {}, fnRows("SELECT [LastError] FROM [ServerQueue]"))
+        Assert.Equal({DBStructure.clsParamVar.GetID(gtypConnection, "STOCK_ORDER_STATUS", eStockOrderStatus.Transferred) & " Booked"}, fnRows("SELECT [StatusID], [Reference] FROM [StockOrder]"))
+        Assert.Equal({"10 10 0 0"}, fnRows("SELECT [QtyOrdered], [SOHQtyOrdered], [QtyReceived], [SOHQtyReceived] FROM [StockOrderLine]"))
+        Assert.Equal({"10 0 B1 " & lBinID}, fnRows("SELECT [QtyOrdered], [QtyReceived], [SerialBatch], [BinLocationID] FROM [StockOrderBatchDetail] WHERE [StockOrderLineID] = (SELECT [ID] FROM [StockOrderLine])"))
+        Assert.Equal({"10"}, fnRows("SELECT [OnOrderQty] FROM [WMS_ProdWH]"))
+    End Sub
+
+    <Fact>
+    Public Sub SMSSentForAManifestLine_MarksThatLineSent()
+        Dim sParam As String = "INSERT INTO [Param] ([Param], [Code], [NumField1]) VALUES (@Param, @Code, @Value)"
+        Dim lManifestType As Long = Insert(sParam, New Hashtable From {{"@Param", "EXPORT_MAILING_TYPE"}, {"@Code", "MANIFEST"}, {"@Value", CInt(EnumEmailAndExportType.Manifest)}})
+        Insert(sParam, New Hashtable From {{"@Param", "MANIFEST_SMS_STATUS"}, {"@Code", "FAILED"}, {"@Value", 0}})
+        Dim lSentID As Long = Insert(sParam, New Hashtable From {{"@Param", "MANIFEST_SMS_STATUS"}, {"@Code", "SENT"}, {"@Value", 1}})
+        Dim lManifestID As Long = Insert("INSERT INTO [TMS_Manifest] ([StatusID]) VALUES (0)", Nothing)
+        Dim lLineIDs As Long() = {1, 2}.Select(Function(i) Insert("INSERT INTO [TMS_ManifestLine] ([ManifestID]) VALUES (@ManifestID)", New Hashtable From {{"@ManifestID", lManifestID}})).ToArray
+        Dim lLogID As Long = Insert("INSERT INTO [SMSLog] ([DocumentTypeID], [DocumentID], [DocumentID_2]) VALUES (@Type, @ManifestID, @LineID)",
+                                    New Hashtable From {{"@Type", lManifestType}, {"@ManifestID", lManifestID}, {"@LineID", lLineIDs(1)}})
+
+        Call New DBStructure.clsSendSMS_MessageMedia().PostProcess(True, lLogID, Nothing, "", gtypConnection)
+        Assert.Equal({0L, lSentID}, gtypConnection.dbcConnector.GetDataSet("SELECT [SMSStatusID] FROM [TMS_ManifestLine] ORDER BY [ID]").Tables(0).Rows.Cast(Of DataRow).Select(Function(r) CLng(r(0))))
+    End Sub
+
+    <Fact>
+    Public Sub BulkPickSlip_PickedOnAHandheld_ShipsEachOrderItsShare_FromTheBinTheStockWasMovedTo()
+        Assert.True(gsecSecurity.Login("admin", "admin", False))
+        ' Ten in bin A-01; two orders of the same product, three and five, on one slip being picked.
+        Dim lPrincipalID As Long = Insert("INSERT INTO [WMS_Principal] ([CustomerID]) VALUES (0)", Nothing)
+        Dim lWarehouseID As Long = Insert("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES ('WH1', 'WH1')", Nothing)
+        Dim lBins As Long() = {"A-01", "B-01"}.Select(Function(sBin) Insert("INSERT INTO [WMS_BinLocation] ([Code], [Description], [WarehouseID]) VALUES (@Code, @Code, @WarehouseID)",
+                                                                              New Hashtable From {{"@Code", sBin}, {"@WarehouseID", lWarehouseID}})).ToArray
+        Dim lProductID As Long = Insert("INSERT INTO [Product] ([Code], [ShortDescription], [LongDescription]) VALUES ('BOLT', 'BOLT', 'BOLT')", Nothing)
+        Assert.True(DBStructure.clsProductWarehouse.InsertWMS_ProdWH(gtypConnection, New cls_WMS_ProdWH With {.ProductID = lProductID, .WarehouseID = lWarehouseID, .PrincipalID = lPrincipalID, .Active = YesNoType.Yes}))
+        Assert.True(DBStructure.clsStockAdjustment.SaveStockAdjustment({New cls_WMS_StockTransaction With {
+            .PrincipalID = lPrincipalID, .WarehouseID = lWarehouseID, .ProductID = lProductID, .BinLocationID = lBins(0), .Qty = 10, .TransactionQty = 10,
+            .TransactionType = StockTransType.STOCKADJUST, .TransactionDate = Now, .DocumentDate = Today, .UserID = gchlHandler.UserID, .Reference = "Count"}}, gtypConnection))
+        Dim lPicking As Long = DBStructure.clsParamVar.GetID(gtypConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.Picking)
+        Dim lSlipID As Long = Insert("INSERT INTO [CustomerOrderBulkSlip] ([SlipNumber], [StatusID], [AssignedToID], [PrincipalID], [WarehouseID]) VALUES ('S1', @Status, @UserID, @PrincipalID, @WarehouseID)",
+                                     New Hashtable From {{"@Status", lPicking}, {"@UserID", gchlHandler.UserID}, {"@PrincipalID", lPrincipalID}, {"@WarehouseID", lWarehouseID}})
+        For Each dQty As Double In {3, 5}
+            Dim typOrder As New cls_CustomerOrder With {.OrderNo = "CO" & dQty, .PrincipalID = lPrincipalID, .WarehouseID = lWarehouseID, .OrderDate = Today, .DeliveryDate = Today,
+                .DateEntered = Now, .LastUpdated = Now, .DeliveryRequired = YesNoType.No, .OperationalStatusID = lPicking}
+            typOrder.CustomerOrderLines.Add(New cls_CustomerOrderLine With {.LineNumber = "1", .ProductID = lProductID, .QtyOrdered = dQty, .SOHQuantity = dQty})
+            With gtypConnection.dbcConnector
+                Assert.True(.BeginTransaction())
+                Assert.True(.ExecTransaction(DBStructure.clsCustomerOrder.GetSQL_Insert_CustomerOrder(typOrder, gtypConnection)))
+                typOrder.ID = .Identity
+                Assert.True(DBStructure.clsCustomerOrder.UpdateCustomerOrder(typOrder, False, False, gtypConnection, Nothing, True))
+                Assert.True(.CommitTransaction())
+            End With
+            Insert("UPDATE [CustomerOrder] SET [BulkPickSlipID] = @SlipID WHERE [ID] = @ID", New Hashtable From {{"@SlipID", lSlipID}, {"@ID", typOrder.ID}})
+        Next
+
+        ' The handheld picked all eight into bin B-01, taking them from A-01.
+        Dim htValues As New Hashtable From {{"@SlipID", lSlipID}, {"@ProductID", lProductID}, {"@PickBin", lBins(1)}, {"@StockBin", lBins(0)}, {"@UserID", gchlHandler.UserID},
+                                            {"@Type", CInt(eServerQueueReferenceType.CustomerOrderBulkPick)}, {"@Action", CInt(eServerQueueAction.CustomerOrderBulkPick)}}
+        Insert("INSERT INTO [ServerCustomerOrderBulkPick] ([BulkPickSlipID], [Notes], [DispatchBinID], [ShortPickFlag]) VALUES (@SlipID, '', 0, 0)", htValues)
+        Insert("INSERT INTO [ServerCustomerOrderBulkPickBatches] ([BulkPickSlipID], [ProductID], [ProductUOMID], [SerialBatch], [GradeID], [BinLocationID], [StockBinLocationID], [PackageID], " &
+               "[QtyPicked], [QtyShipped], [PickedFlag], [CrossDockFlag], [CNItemLineID], [DestinationID]) VALUES (@SlipID, @ProductID, 0, '', 0, @PickBin, @StockBin, 0, 8, 8, 1, 0, 0, 0)", htValues)
+        Insert("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [UserID]) VALUES (@Type, @SlipID, @Action, GETDATE(), @UserID)", htValues)
+        DBStructure.clsServerQueue.ProcessQueue(gtypConnection, Nothing, True)
+
+        Dim fnRows As Func(Of String, String()) = Function(sSQL) gtypConnection.dbcConnector.GetDataSet(sSQL).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(o) If(TypeOf o Is String, o, CDec(o))))).ToArray
+        Assert.Equal(New String() {}, fnRows("SELECT [LastError] FROM [ServerQueue]"))
+        Assert.Equal({"3 3", "5 5"}, fnRows("SELECT [QtyOrdered], [QtyShipped] FROM [CustomerOrderLine] ORDER BY [ID]"))
+        Assert.Equal({lBins(0) & " 2 0", lBins(1) & " 8 8"}, fnRows("SELECT [BinLocationID], [SOHQty], [ReservedQty] FROM [WMS_ProdWHBatchBin] ORDER BY [BinLocationID]"))
+        Assert.Equal({"8"}, fnRows("SELECT [CommittedQty] FROM [WMS_ProdWHBatch]"))
+        Assert.Equal({DBStructure.clsParamVar.GetID(gtypConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.Picked) & " 1"}, fnRows("SELECT DISTINCT [OperationalStatusID], [WasPicked] FROM [CustomerOrder]"))
+    End Sub
+
+    <Fact>
+    Public Sub PurchaseOrderReceivedOnAHandheld_IsMadeWithItsReceivedLine()
+        Assert.True(gsecSecurity.Login("admin", "admin", False))
+        Dim lPrincipalID As Long = Insert("INSERT INTO [WMS_Principal] ([CustomerID]) VALUES (0)", Nothing)
+        Dim lWarehouseID As Long = Insert("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES ('WH1', 'WH1')", Nothing)
+        Dim lBinID As Long = Insert("INSERT INTO [WMS_BinLocation] ([Code], [Description], [WarehouseID]) VALUES ('R-01', 'R-01', @WarehouseID)", New Hashtable From {{"@WarehouseID", lWarehouseID}})
+        Dim lProductID As Long = Insert("INSERT INTO [Product] ([Code], [ShortDescription], [LongDescription]) VALUES ('NUT', 'NUT', 'NUT')", Nothing)
+        Assert.True(DBStructure.clsProductWarehouse.InsertWMS_ProdWH(gtypConnection, New cls_WMS_ProdWH With {.ProductID = lProductID, .WarehouseID = lWarehouseID, .PrincipalID = lPrincipalID, .Active = YesNoType.Yes}))
+
+        ' Six of a batch received on a handheld into bin R-01, with no order before it (its own number 7001).
+        Dim htValues As New Hashtable From {{"@PrincipalID", lPrincipalID}, {"@WarehouseID", lWarehouseID}, {"@ProductID", lProductID}, {"@BinID", lBinID}, {"@UserID", gchlHandler.UserID},
+                                            {"@Received", DBStructure.clsParamVar.GetID(gtypConnection, "PURCHASE_ORDER_STATUS", 2)}, {"@Today", Today},
+                                            {"@Type", CInt(eServerQueueReferenceType.PurchaseOrder)}, {"@Action", CInt(eServerQueueAction.Update)}}
+        Insert("INSERT INTO [ServerPurchaseOrder] ([PurchaseOrderID], [OrderNo], [BackOrderNo], [OrderDate], [DateWanted], [AllowBackOrderFlag], [PrincipalID], [WarehouseID], [SupplierID], " &
+               "[Reference], [DeliveryDocketNo], [StatusID], [ReceiptDate], [UserID]) VALUES (7001, 'P7001', '', @Today, @Today, 0, @PrincipalID, @WarehouseID, 0, 'Came in', 'DD7', @Received, @Today, @UserID)", htValues)
+        Insert("INSERT INTO [ServerPurchaseOrderBinLine] ([PurchaseOrderID], [PurchaseOrderLineID], [ProductID], [SerialBatch], [QtyReceived], [UOMID], [GradeID], [BinLocationID]) " &
+               "VALUES (7001, 0, @ProductID, 'L1', 6, 0, 0, @BinID)", htValues)
+        Insert("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [UserID]) VALUES (@Type, 7001, @Action, GETDATE(), @UserID)", htValues)
+        DBStructure.clsServerQueue.ProcessQueue(gtypConnection, Nothing, True)
+
+        Dim fnRows As Func(Of String, String()) = Function(sSQL) gtypConnection.dbcConnector.GetDataSet(sSQL).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(o) If(TypeOf o Is String, o, CDec(o))))).ToArray
+        Assert.Equal(New String() {}, fnRows("SELECT [LastError] FROM [ServerQueue]"))
+        Assert.Equal({htValues("@Received") & " Came in DD7"}, fnRows("SELECT [StatusID], [Reference], [DeliveryDocketNo] FROM [PurchaseOrder]"))
+        Assert.Equal({"6 6"}, fnRows("SELECT [QtyOrdered], [QtyReceived] FROM [PurchaseOrderLine]"))
+        Assert.Equal({"6 L1 " & lBinID}, fnRows("SELECT [QtyReceived], [SerialBatch], [BinLocationID] FROM [PurchaseOrderBatchDetail]"))
+    End Sub
+
+    <Fact>
+    Public Sub SyncedPurchaseOrderLines_PutTheirWarehousesOnOrderRight()
+        ' An entered order wanting six more of the product, a cancelled one wanting seven; the warehouse says ninety-nine on order.
+        Dim lWarehouseID As Long = Insert("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES ('WH1', 'WH1')", Nothing)
+        Insert("INSERT INTO [WMS_ProdWH] ([ProductID], [WarehouseID], [PrincipalID], [OnOrderQty]) VALUES (3, @WarehouseID, 1, 99)", New Hashtable From {{"@WarehouseID", lWarehouseID}})
+        Dim gLine As Guid = Guid.NewGuid()
+        For Each oRow As Object() In {New Object() {ePurchaseOrderStatus.Entered, 8, 2, gLine.ToString}, New Object() {ePurchaseOrderStatus.Cancelled, 7, 0, Guid.NewGuid().ToString}}
+            Dim lOrderID As Long = Insert("INSERT INTO [PurchaseOrder] ([WarehouseID], [StatusID]) VALUES (@WarehouseID, @Status)",
+                                          New Hashtable From {{"@WarehouseID", lWarehouseID}, {"@Status", DBStructure.clsParamVar.GetID(gtypConnection, "PURCHASE_ORDER_STATUS", CInt(oRow(0)))}})
+            Insert("INSERT INTO [PurchaseOrderLine] ([PurchaseOrderID], [ProductID], [SOHQtyOrdered], [SOHQtyReceived], [GUID]) VALUES (@OrderID, 3, @Ordered, @Received, @GUID)",
+                   New Hashtable From {{"@OrderID", lOrderID}, {"@Ordered", oRow(1)}, {"@Received", oRow(2)}, {"@GUID", oRow(3)}})
+        Next
+        Assert.True(DBStructure.clsSyncConfig.PostProcessPurchaseOrderLines(gtypConnection, Nothing, New List(Of cls_Sync.SyncResult) From {New cls_Sync.SyncResult With {.GUID = gLine}}))
+        Assert.Equal(6D, CDec(gtypConnection.dbcConnector.GetDataSet("SELECT [OnOrderQty] FROM [WMS_ProdWH]").Tables(0).Rows(0)(0)))
+    End Sub
+
+    <Fact>
+    Public Sub SalesOrderBulkPickSlip_PickedOnAHandheld_ShipsEachOrderItsShare_AndReservesInsteadOfCommitting()
+        Assert.True(gsecSecurity.Login("admin", "admin", False))
+        ' Ten in bin A-01; two sales orders of the same product, three and five, committed, on one slip whose pick job is out.
+        Dim lPrincipalID As Long = Insert("INSERT INTO [WMS_Principal] ([CustomerID]) VALUES (0)", Nothing)
+        Dim lWarehouseID As Long = Insert("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES ('WH1', 'WH1')", Nothing)
+        Dim lBinID As Long = Insert("INSERT INTO [WMS_BinLocation] ([Code], [Description], [WarehouseID]) VALUES ('A-01', 'A-01', @WarehouseID)", New Hashtable From {{"@WarehouseID", lWarehouseID}})
+        Dim lProductID As Long = Insert("INSERT INTO [Product] ([Code], [ShortDescription], [LongDescription]) VALUES ('BOLT', 'BOLT', 'BOLT')", Nothing)
+        Assert.True(DBStructure.clsProductWarehouse.InsertWMS_ProdWH(gtypConnection, New cls_WMS_ProdWH With {.ProductID = lProductID, .WarehouseID = lWarehouseID, .PrincipalID = lPrincipalID, .Active = YesNoType.Yes}))
+        Assert.True(DBStructure.clsStockAdjustment.SaveStockAdjustment({New cls_WMS_StockTransaction With {
+            .PrincipalID = lPrincipalID, .WarehouseID = lWarehouseID, .ProductID = lProductID, .BinLocationID = lBinID, .Qty = 10, .TransactionQty = 10,
+            .TransactionType = StockTransType.STOCKADJUST, .TransactionDate = Now, .DocumentDate = Today, .UserID = gchlHandler.UserID, .Reference = "Count"}}, gtypConnection))
+        Dim lPickJob As Long = DBStructure.clsParamVar.GetID(gtypConnection, "SALES_ORDER_PHYSICAL_STATUS", eSalesOrdPhysicalStatus.PickJobGenerated)
+        Dim lSlipID As Long = Insert("INSERT INTO [SalesOrderBulkSlip] ([SlipNumber], [StatusID], [AssignedToID], [WarehouseID]) VALUES ('S1', @Status, @UserID, @WarehouseID)",
+                                     New Hashtable From {{"@Status", lPickJob}, {"@UserID", gchlHandler.UserID}, {"@WarehouseID", lWarehouseID}})
+        For Each dQty As Double In {3, 5}
+            Dim lOrderID As Long = Insert("INSERT INTO [SalesOrder] ([OrderNo], [OperationalStatusID], [BulkPickSlipID]) VALUES ('SO1', @Status, @SlipID)", New Hashtable From {{"@Status", lPickJob}, {"@SlipID", lSlipID}})
+            Insert("INSERT INTO [SalesOrderLine] ([SalesOrderID], [ProductID], [WarehouseID], [QtyOrdered], [SOHQtyOrdered]) VALUES (@OrderID, @ProductID, @WarehouseID, @Qty, @Qty)",
+                   New Hashtable From {{"@OrderID", lOrderID}, {"@ProductID", lProductID}, {"@WarehouseID", lWarehouseID}, {"@Qty", dQty}})
+            Assert.True(DBStructure.clsSalesOrderLine.ReApplyCommittments(lOrderID, lPickJob, gtypConnection))
+        Next
+        Dim fnRows As Func(Of String, String()) = Function(sSQL) gtypConnection.dbcConnector.GetDataSet(sSQL).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(o) If(TypeOf o Is String, o, CDec(o))))).ToArray
+        Assert.Equal({"8"}, fnRows("SELECT [CommittedQty] FROM [WMS_ProdWH]"))
+
+        ' The handheld picked all eight from A-01, and the server's queue applies the pick.
+        Dim htValues As New Hashtable From {{"@SlipID", lSlipID}, {"@ProductID", lProductID}, {"@BinID", lBinID}, {"@UserID", gchlHandler.UserID},
+                                            {"@Type", CInt(eServerQueueReferenceType.SalesOrderBulkSlip)}, {"@Action", CInt(eServerQueueAction.Update)}}
+        Insert("INSERT INTO [ServerSalesOrderBulkPick] ([BulkPickSlipID], [Notes], [DispatchBinID], [ShortPickFlag]) VALUES (@SlipID, '', 0, 0)", htValues)
+        Insert("INSERT INTO [ServerSalesOrderBulkPickBatches] ([BulkPickSlipID], [ProductID], [SerialBatch], [GradeID], [QtyShipped], [QtyPicked], [PickedFlag], [ProductUOMID], [PackageID], [BinLocationID]) " &
+               "VALUES (@SlipID, @ProductID, '', 0, 8, 8, 1, 0, 0, @BinID)", htValues)
+        Insert("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [UserID]) VALUES (@Type, @SlipID, @Action, GETDATE(), @UserID)", htValues)
+        DBStructure.clsServerQueue.ProcessQueue(gtypConnection, Nothing, True)
+
+        Assert.Equal(New String() {}, fnRows("SELECT [LastError] FROM [ServerQueue]"))
+        Assert.Equal({"3 3", "5 5"}, fnRows("SELECT [QtyOrdered], [QtyShipped] FROM [SalesOrderLine] ORDER BY [ID]"))
+        Assert.Equal({"10 8"}, fnRows("SELECT [SOHQty], [ReservedQty] FROM [WMS_ProdWHBatchBin]"))
+        Assert.Equal({"0"}, fnRows("SELECT [CommittedQty] FROM [WMS_ProdWH]"))
+        Dim lPicked As Long = DBStructure.clsParamVar.GetID(gtypConnection, "SALES_ORDER_PHYSICAL_STATUS", eSalesOrdPhysicalStatus.Picked)
+        Assert.Equal({CStr(lPicked)}, fnRows("SELECT [OperationalStatusID] FROM [SalesOrder] UNION SELECT [StatusID] FROM [SalesOrderBulkSlip]"))
+    End Sub
+
+    <Fact>
+    Public Sub ServiceChargeWhoseLinesMissItsTotal_IsRefusedByTheDatabase_OneThatAddsUpIsNot()
+        ' Lines of 40 and 60 under a charge of 100.50; the same lines under a charge of 100.
+        Dim fnCharge As Func(Of Decimal, Long) = Function(decSubTotal)
+                                                     Dim lChargeID As Long = Insert("INSERT INTO [WMS_ServiceCharge] ([ServiceChargeNo], [SubTotal]) VALUES ('SC1', @SubTotal)", New Hashtable From {{"@SubTotal", decSubTotal}})
+                                                     For Each dTotal As Double In {40, 60}
+                                                         Insert("INSERT INTO [WMS_ServiceChargeLine] ([ServiceChargeID], [LineTotal]) VALUES (@ChargeID, @Total)", New Hashtable From {{"@ChargeID", lChargeID}, {"@Total", dTotal}})
+                                                     Next
+                                                     Return lChargeID
+                                                 End Function
+        For Each oCase As Object() In {New Object() {100.5D, False}, New Object() {100D, True}}
+            Dim lChargeID As Long = fnCharge(CDec(oCase(0)))
+            Assert.True(gtypConnection.dbcConnector.BeginTransaction())
+            Assert.Equal(CBool(oCase(1)), DBStructure.clsPreInvoice_ServiceCharge.AddToConsolidatedPreInvoice(lChargeID, 1, gtypConnection))
+            gtypConnection.dbcConnector.RollbackTransaction()
+        Next
     End Sub
 
     <Fact>
