@@ -332,8 +332,8 @@ Public Class clsWarehouse
                 Else
                     bCont = typConnection.dbcConnector.ExecTransaction(sSaveSQL)
                 End If
-                ' The new warehouse's ID, which its targets and the caller's later saves name.
-                If bCont Then typWarehouse.ID = CLng(typConnection.dbcConnector.GetDataSet("SELECT [ID] FROM [WMS_Warehouse] WHERE [Code] = @Code", "Table", New Hashtable From {{"@Code", typWarehouse.Code}}).Tables(0).Rows(0)(0))
+                ' The new warehouse's ID (the newest of its code), which its targets and the caller's later saves name.
+                If bCont Then typWarehouse.ID = CLng(typConnection.dbcConnector.GetDataSet("SELECT MAX([ID]) FROM [WMS_Warehouse] WHERE [Code] = @Code", "Table", New Hashtable From {{"@Code", typWarehouse.Code}}).Tables(0).Rows(0)(0))
 
             End If
 
