@@ -13,7 +13,7 @@ Public Class MessagingJobTests
 
     ''' <summary>
     ''' A database of its own per test (004 caches parameters by database name), the seed user logged
-    ''' in, the e-mail log's set-up (parameter lists) and a debtor with two addresses.
+    ''' in (the e-mail log's lists and number series come from the seed) and a debtor with two addresses.
     ''' </summary>
     Public Sub New()
         Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
@@ -30,18 +30,6 @@ Public Class MessagingJobTests
         Assert.True(gsecSecurity.Login("admin", "admin", False))
 
         With gtypConnection.dbcConnector
-            Dim sParam As String = "INSERT INTO [Param] ([Param], [Code], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES (@Param, @Code, @NumField1, @NumField2, @TextField1, @TextField2, @TextField3)"
-            For Each oRow As Object() In {New Object() {"AUTO_NUMBER", "EMAIL_LOG_HEADER", 6, 1, "EmailLogHeader", "RunningNo", "EL"},
-                                          New Object() {"EMAILLOG_RUN_TYPE", "DOCUMENT_TEMPLATE", CInt(EnumEmailLogRunType.DocumentTemplate), 0, "", "", ""},
-                                          New Object() {"EMAILLOGDETAIL_RUN_TYPE", "DOCUMENT_TEMPLATE", CInt(EnumEmailLogDetailRunType.DocumentTemplate), 0, "", "", ""},
-                                          New Object() {"EMAILLOG_STATUS", "OUTSTANDING", CInt(EnumEmailLogStatus.Outstanding), 0, "", "", ""},
-                                          New Object() {"EMAILLOGDETAIL_STATUS", "OUTSTANDING", CInt(EnumEmailLogDetailStatus.Outstanding), 0, "", "", ""},
-                                          New Object() {"EMAILLOGDETAIL_STATUS", "READY", CInt(EnumEmailLogDetailStatus.readytosend), 0, "", "", ""},
-                                          New Object() {"EMAILLOGDETAIL_STATUS", "REJECTED", CInt(EnumEmailLogDetailStatus.Rejected), 0, "", "", ""},
-                                          New Object() {"EMAILLOG_RUN_TYPE", "NOTIFICATION", CInt(EnumEmailLogRunType.Notification), 0, "", "", ""},
-                                          New Object() {"EMAILLOGDETAIL_RUN_TYPE", "NOTIFICATION", CInt(EnumEmailLogDetailRunType.Notification), 0, "", "", ""}}
-                Assert.True(.ExecSQL(sParam, New Hashtable From {{"@Param", oRow(0)}, {"@Code", oRow(1)}, {"@NumField1", oRow(2)}, {"@NumField2", oRow(3)}, {"@TextField1", oRow(4)}, {"@TextField2", oRow(5)}, {"@TextField3", oRow(6)}}))
-            Next
             Assert.True(.ExecSQL("INSERT INTO [Debtor] ([DebtorNo], [DebtorName]) VALUES (@No, @Name)", New Hashtable From {{"@No", "D100"}, {"@Name", "Harbour Traders"}}))
             _lDebtorID = .Identity
             For Each sAddress As String In {"accounts@harbour.example", "owner@harbour.example"}
@@ -54,6 +42,10 @@ Public Class MessagingJobTests
     Private Shared Function Scalar(ByVal sSQL As String, Optional ByVal htParameters As Hashtable = Nothing) As Object
         Dim dtsData As DataSet = gtypConnection.dbcConnector.GetDataSet(sSQL, "Table", If(htParameters, New Hashtable))
         Return dtsData.Tables(0).Rows(0)(0)
+    End Function
+
+    Private Shared Function StatusID(ByVal eStatus As EnumEmailLogDetailStatus) As Long
+        Return CLng(Scalar("SELECT [ID] FROM [Param] WHERE [Param] = 'EMAILLOGDETAIL_STATUS' AND [NumField1] = @Value", New Hashtable From {{"@Value", CInt(eStatus)}}))
     End Function
 
     ''' <summary>The letter as the template screen saves it.</summary>
@@ -79,14 +71,14 @@ Public Class MessagingJobTests
         Dim drwLine As DataRow = gtypConnection.dbcConnector.GetDataSet("SELECT * FROM [EmailLogLines]").Tables(0).Rows(0)
         Assert.Equal("Account D100 of Harbour Traders", drwLine("Subject"))
         Assert.Equal("<p>Dear customer</p>", drwLine("Emailbody"))
-        Assert.Equal(CLng(Scalar("SELECT [ID] FROM [Param] WHERE [Param] = 'EMAILLOGDETAIL_STATUS' AND [Code] = 'READY'")), CLng(drwLine("StatusID")))
+        Assert.Equal(StatusID(EnumEmailLogDetailStatus.Ready), CLng(drwLine("StatusID")))
         Assert.Equal({"accounts@harbour.example", "owner@harbour.example"},
                      gtypConnection.dbcConnector.GetDataSet("SELECT [EmailAddress] FROM [EmailLogLineAddress] ORDER BY [ID]").Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString))
     End Sub
 
     <Fact>
-    Public Sub EmailLog_WritesNothingForARunTypeWithoutSetUp_AndRejectsALineItCannotMakeOnce()
-        Assert.False(DBStructure.clsEmailLog.CreateEmailLog(EnumEmailLogRunType.Invoice, _lDebtorID, gtypConnection, EnumEmailLogDetailRunType.Invoice))
+    Public Sub EmailLog_WritesNothingForARunTypeItsListLacks_AndRejectsALineItCannotMakeOnce()
+        Assert.False(DBStructure.clsEmailLog.CreateEmailLog(CType(99, EnumEmailLogRunType), _lDebtorID, gtypConnection, EnumEmailLogDetailRunType.Invoice))
         Assert.Equal(0L, CLng(Scalar("SELECT COUNT(*) FROM [EmailLogHeader]")))
 
         ' An inactive letter cannot be made: its line is rejected, without receivers, and not tried again.
@@ -95,7 +87,7 @@ Public Class MessagingJobTests
         End Using
         Using typEmailLog As New DBStructure.clsEmailLog(gtypConnection)
             Assert.True(typEmailLog.CreateOutstandingEmail())
-            Assert.Equal(CLng(Scalar("SELECT [ID] FROM [Param] WHERE [Param] = 'EMAILLOGDETAIL_STATUS' AND [Code] = 'REJECTED'")), CLng(Scalar("SELECT [StatusID] FROM [EmailLogLines]")))
+            Assert.Equal(StatusID(EnumEmailLogDetailStatus.Rejected), CLng(Scalar("SELECT [StatusID] FROM [EmailLogLines]")))
             Assert.Equal(0L, CLng(Scalar("SELECT COUNT(*) FROM [EmailLogLineAddress]")))
             Assert.False(typEmailLog.CreateOutstandingEmail())
         End Using
@@ -145,6 +137,229 @@ Public Class MessagingJobTests
             ' Both preferences on: the event's notification is enabled, and the notification run sends it.
             Assert.Equal(1, DBStructure.clsProcessNotification.ProcessNotifications(gtypConnection).NotificationsProcessed)
         End With
+    End Sub
+
+    ''' <summary>
+    ''' A local server started for a test (Debian's python3-pyftpdlib, openssh-server), killed by the
+    ''' test; ready once its port answers.
+    ''' </summary>
+    Private Shared Function StartServer(ByVal sProgram As String, ByVal sArguments As String, ByVal iPort As Integer) As Process
+        Dim prcServer As Process = Process.Start(New ProcessStartInfo(sProgram, sArguments) With {.UseShellExecute = False, .RedirectStandardError = True, .RedirectStandardOutput = True})
+        prcServer.BeginErrorReadLine()
+        prcServer.BeginOutputReadLine()
+        For iTry As Integer = 1 To 50
+            Try
+                Call New Net.Sockets.TcpClient("127.0.0.1", iPort).Close()
+                Return prcServer
+            Catch ex As Net.Sockets.SocketException
+                Threading.Thread.Sleep(200)
+            End Try
+        Next
+        prcServer.Kill()
+        Throw New InvalidOperationException(sProgram & " did not start on port " & iPort)
+    End Function
+
+    Private Shared Function NewFolder(ByVal sName As String) As String
+        Dim sFolder As String = Path.Combine(Path.GetTempPath(), "LANTAVIA " & sName)
+        If Directory.Exists(sFolder) Then Directory.Delete(sFolder, True)
+        Directory.CreateDirectory(sFolder)
+        Return sFolder
+    End Function
+
+    <Fact>
+    Public Sub DataTransferAction_SendsAFileToAnFtpServerOnTheActionsPortAndFetchesItBack()
+        Dim sServerRoot As String = NewFolder("FTP server"), sOutbox As String = NewFolder("FTP outbox"), sInbox As String = NewFolder("FTP inbox")
+        File.WriteAllText(Path.Combine(sOutbox, "manifest 7.csv"), "ManifestNo,Lines" & vbCrLf & "M7,2" & vbCrLf)
+        Dim prcServer As Process = StartServer("/usr/bin/python3", "-m pyftpdlib -i 127.0.0.1 -p 2121 -w -u transfer -P secret -d """ & sServerRoot & """", 2121)
+        Try
+            ' The data transfer job's actions as its screen saves them: up into outbound, then back.
+            Dim typUpload As New LANTAVIA.Entities.cls_DT_Action With {.IPAddress = "127.0.0.1", .PortNo = 2121, .Username = "transfer", .Password = "secret",
+                                                                       .SourceDirectory = sOutbox, .SourceFile = "*.csv", .TargetDirectory = "outbound"}
+            Assert.True(DBStructure.clsDTFTP.Upload(gtypConnection, typUpload))
+            Assert.Equal("ManifestNo,Lines" & vbCrLf & "M7,2" & vbCrLf, File.ReadAllText(Path.Combine(sServerRoot, "outbound", "manifest 7.csv")))
+
+            Dim typDownload As New LANTAVIA.Entities.cls_DT_Action With {.IPAddress = "127.0.0.1", .PortNo = 2121, .Username = "transfer", .Password = "secret",
+                                                                         .SourceDirectory = "outbound", .SourceFile = "*.csv", .TargetDirectory = sInbox}
+            Assert.True(DBStructure.clsDTFTP.Download(gtypConnection, typDownload))
+            Assert.Equal("ManifestNo,Lines" & vbCrLf & "M7,2" & vbCrLf, File.ReadAllText(Path.Combine(sInbox, "manifest 7.csv")))
+
+            ' A refused login fails with the server's answer in the log, a refused connection with why.
+            typDownload.Password = "wrong"
+            Assert.False(DBStructure.clsDTFTP.Download(gtypConnection, typDownload))
+            Assert.Contains("530", DBStructure.clsDTFTP._sLog)
+            typDownload.PortNo = 2122
+            Assert.False(DBStructure.clsDTFTP.Download(gtypConnection, typDownload))
+            Assert.Contains("Unable to connect", DBStructure.clsDTFTP._sLog)
+        Finally
+            prcServer.Kill()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SyncConfiguration_NewRowOfTheGridIsSavedWithNothingSyncedYet()
+        ' The sync configurations grid: its table, a row added as the user adds one.
+        Dim tblConfigs As DataTable = gtypConnection.dbcConnector.GetDataSet(DBStructure.clsSyncConfig.GetSQL_SyncConfig(gtypConnection, " WHERE 1 = 0")).Tables(0)
+        Dim sGuid As String = Guid.NewGuid.ToString
+        tblConfigs.Rows.Add(0, "DBStructure.cls_ParamSync", 0, DBNull.Value, DBNull.Value, DBNull.Value, DBNull.Value, 1, sGuid, 100, 50, 0, DBNull.Value, 15, 0)
+
+        Assert.True(DBStructure.clsSyncConfig.UpdateSyncConfigs(tblConfigs, gtypConnection), gchlHandler.GetMessageHistory())
+        Dim drwSaved As DataRow = gtypConnection.dbcConnector.GetDataSet("SELECT * FROM [SyncConfig]").Tables(0).Rows.Cast(Of DataRow).Single
+        Assert.Equal(CLng(drwSaved("ID")), CLng(tblConfigs.Rows(0)("ID")))
+        Assert.Equal({"DBStructure.cls_ParamSync", sGuid, "100", "50", "0", "0"},
+                     {drwSaved("ClassName"), drwSaved("GUID"), drwSaved("ChunkSizeGET"), drwSaved("ChunkSizePOST"), drwSaved("LastPostSyncID"), drwSaved("LastGetSyncID")}.Select(Function(o) o.ToString))
+    End Sub
+
+    Private Shared Function Run(ByVal sProgram As String, ByVal sArguments As String) As String
+        Using prcTool As Process = Process.Start(New ProcessStartInfo(sProgram, sArguments) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Dim sOutput As String = prcTool.StandardOutput.ReadToEnd
+            prcTool.WaitForExit()
+            Return sOutput
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub ConsignmentEvent_IsSentAsACsvFileToAnSftpServer()
+        ' An SSH server on this machine (openssh-server) that knows the notification's key; the
+        ' upload's file comes back from its folder.
+        Dim sServer As String = NewFolder("SFTP").Replace(" ", "-")
+        Directory.CreateDirectory(sServer)
+        Directory.CreateDirectory(Path.Combine(sServer, "upload"))
+        Directory.CreateDirectory("/run/sshd")
+        For Each sKey As String In {"host_key", "client_key"}
+            If File.Exists(Path.Combine(sServer, sKey)) Then File.Delete(Path.Combine(sServer, sKey))
+            Run("ssh-keygen", "-q -t ed25519 -N """" -f " & Path.Combine(sServer, sKey))
+        Next
+        File.Copy(Path.Combine(sServer, "client_key.pub"), Path.Combine(sServer, "authorized_keys"), True)
+        File.WriteAllText(Path.Combine(sServer, "sshd_config"), String.Join(vbLf, "Port 2222", "ListenAddress 127.0.0.1", "HostKey " & sServer & "/host_key",
+                                                                         "AuthorizedKeysFile " & sServer & "/authorized_keys", "PidFile " & sServer & "/sshd.pid", "PasswordAuthentication no",
+                                                                         "StrictModes no", "UsePAM no", "Subsystem sftp internal-sftp") & vbLf)
+        Dim sFingerprint As String = Run("ssh-keygen", "-l -E sha256 -f " & sServer & "/host_key.pub").Split(" "c)(1)
+        Dim prcServer As Process = StartServer("/usr/sbin/sshd", "-D -e -f " & sServer & "/sshd_config", 2222)
+        Try
+            With gtypConnection.dbcConnector
+                ' The set-up screens' rows: events on, the event type and its data
+                ' query, delivery by FTP as a flat file, and the debtor's event set-up naming the SFTP
+                ' server, its key and the file, which holds the consignment and the debtor.
+                Dim lYesID As Long = CLng(Scalar("SELECT [ID] FROM [Param] WHERE [Param] = 'YESNO' AND [Code] = 'Yes'"))
+                For Each sPreference As String In {"ENABLE_EVENTS", "CREATE_NOTIFICATIONS", "PROCESS_NOTIFICATIONS"}
+                    Assert.True(.ExecSQL("INSERT INTO [ClientPreferences] ([FieldName], [DefaultID]) VALUES (@Name, @Yes)", New Hashtable From {{"@Name", sPreference}, {"@Yes", lYesID}}))
+                Next
+                Dim sParam As String = "INSERT INTO [Param] ([Param], [Code], [NumField1], [NumField3], [TextField1]) VALUES (@Param, @Code, @NumField1, 0, @TextField1)"
+                Assert.True(.ExecSQL(sParam, New Hashtable From {{"@Param", "EVENTTYPE"}, {"@Code", "CONSIGNMENT_CREATED"}, {"@NumField1", CInt(eEventType.ConsignmentCreated)}, {"@TextField1", "EVENT_CONSIGNMENT"}}))
+                Dim lEventTypeID As Long = .Identity
+                Assert.True(.ExecSQL(sParam, New Hashtable From {{"@Param", "NOTIFICATION_DELIVERYTYPE"}, {"@Code", "FTP"}, {"@NumField1", CInt(eNotificationDeliveryType.FTP)}, {"@TextField1", ""}}))
+                Dim lDeliveryTypeID As Long = .Identity
+                Assert.True(.ExecSQL(sParam, New Hashtable From {{"@Param", "NOTIFICATION_DATATYPE"}, {"@Code", "FLATFILE"}, {"@NumField1", CInt(eNotificationDataType.FlatFile)}, {"@TextField1", ""}}))
+                Dim lDataTypeID As Long = .Identity
+                Assert.True(.ExecSQL("INSERT INTO [SQL_Statements] ([Name], [SQL_Statement]) VALUES ('EVENT_CONSIGNMENT', @SQL)",
+                                     New Hashtable From {{"@SQL", "SELECT [ID] AS [DebtorID], [DebtorNo], %ConsignmentID% AS [ConsignmentID] FROM [Debtor] WHERE [DebtorNo] = 'D100'"}}))
+                Dim sKey As String = File.ReadAllText(Path.Combine(sServer, "client_key"))
+                DBStructure.gEncryption.Encrypt(sKey)
+                DBStructure.gEncryption.Encrypt(sFingerprint)
+                Assert.True(.ExecSQL("INSERT INTO [EventSetup] ([DebtorID], [EventTypeID], [DataTypeID], [DeliveryTypeID], [Url], [UserName], [UseSFTPFlag], [SFTPPrivateKey], [SFTPServerFingerprint], [FileName], [FileExtension], [FileIncludesHeaders], [FieldSeparator]) " &
+                                     "VALUES (@Debtor, @EventType, @DataType, @DeliveryType, @Url, @User, 1, @Key, @Fingerprint, 'CONSIGNMENT_<<CONSIGNMENTID>>', 'csv', 1, ',')",
+                                     New Hashtable From {{"@Debtor", _lDebtorID}, {"@EventType", lEventTypeID}, {"@DataType", lDataTypeID}, {"@DeliveryType", lDeliveryTypeID},
+                                                         {"@Url", "sftp://127.0.0.1:2222" & sServer & "/upload"}, {"@User", Environment.UserName}, {"@Key", sKey}, {"@Fingerprint", sFingerprint}}))
+                Dim lSetupID As Long = .Identity
+                For Each sField As String In {"ConsignmentID", "DebtorNo"}
+                    Assert.True(.ExecSQL("INSERT INTO [EventFieldAvailable] ([EventTypeID], [FieldName]) VALUES (@EventType, @Field)", New Hashtable From {{"@EventType", lEventTypeID}, {"@Field", sField}}))
+                    Assert.True(.ExecSQL("INSERT INTO [EventFieldSetup] ([EventFieldID], [EventSetupID], [EventTypeID], [OrderPosition]) VALUES (@Field, @Setup, @EventType, @Field)",
+                                         New Hashtable From {{"@Field", .Identity}, {"@Setup", lSetupID}, {"@EventType", lEventTypeID}}))
+                Next
+
+                ' The event becomes a notification for the FTP set-up, and the notification run exports it.
+                Assert.True(DBStructure.clsEvent.CreateConsignmentEvent(eEventType.ConsignmentCreated, 42, 0, 0, Guid.NewGuid, gtypConnection))
+                Assert.Equal(1, DBStructure.clsCreateNotification.CreateNotifications(gtypConnection).NotificationsCreated)
+                Assert.Equal(1, DBStructure.clsProcessNotification.ProcessNotifications(gtypConnection).NotificationsProcessed)
+            End With
+            Assert.Equal({"""ConsignmentID"",""DebtorNo""", "42,""D100"""}, File.ReadAllLines(Path.Combine(sServer, "upload", "CONSIGNMENT_42.csv")))
+            Assert.Equal("SFTP Upload succeeded", Scalar("SELECT [Response] FROM [NotificationLog]"))
+        Finally
+            prcServer.Kill()
+        End Try
+    End Sub
+
+
+    <Fact>
+    Public Sub ImportTemplate_IsSavedAndRunOnATwoLineProductFile()
+        With gtypConnection.dbcConnector
+            ' The import set-up screens' rows (Param lists): the data types, the product code and
+            ' description column types (the code's match, a product ID, kept in the working column
+            ' ProductID), the product data destination, and the template: its name and two fields.
+            Dim sParam As String = "INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [NumField3], [NumField10], [TextField1], [TextField2], [TextField3], [TextField4], [TextField5], [FlagField1], [FlagField2]) " &
+                                   "VALUES (@Param, @Code, @Code, @NumField1, @NumField2, @NumField3, @NumField10, @TextField1, '', @TextField3, '', '', 0, 0)"
+            Dim fnParam As Func(Of String, String, Long, Long, Long, Integer, String, Long) =
+                Function(sList, sCode, lNum1, lNum2, lNum3, iNum10, sText)
+                    Assert.True(.ExecSQL(sParam, New Hashtable From {{"@Param", sList}, {"@Code", sCode}, {"@NumField1", lNum1}, {"@NumField2", lNum2}, {"@NumField3", lNum3}, {"@NumField10", iNum10},
+                                                                      {"@TextField1", If(sList = "IMPORT_TEMPLATE_FIELDS", sText, "")}, {"@TextField3", If(sList = "IMPORT_TEMPLATE_FIELDS", "", sText)}}))
+                    Return .Identity
+                End Function
+            Dim lStringID As Long = fnParam("DATA_TYPE", "STRING", enumDataType.String, 0, 0, 0, "")
+            Dim lNumberID As Long = fnParam("DATA_TYPE", "NUMBER", enumDataType.Number, 0, 0, 0, "")
+            Dim lCodeTypeID As Long = fnParam("IMPORT_TEMPLATE_COLUMN_TYPE", "PRODUCT_CODE", DBStructure.enumImportTemplateColumnType.ProductCode, lNumberID, 0, 0, "ProductID")
+            Dim lDescriptionTypeID As Long = fnParam("IMPORT_TEMPLATE_COLUMN_TYPE", "PRODUCT_SHORT_DESC", DBStructure.enumImportTemplateColumnType.ProductShortDesc, lStringID, 0, 0, "")
+            Dim lDestinationID As Long = fnParam("IMPORT_GENERAL_DESTINATION_TYPE", "PRODUCT", 0, 0, 0, enumImportGenDestinationType.ProductData, "")
+            Dim lTemplateID As Long = fnParam("IMPORT_TEMPLATE_NAMES", "PRODUCTS", lDestinationID, 0, 0, 0, "")
+            fnParam("IMPORT_TEMPLATE_FIELDS", "Product code", lTemplateID, 0, lCodeTypeID, 0, "Product Code")
+            fnParam("IMPORT_TEMPLATE_FIELDS", "Description", lTemplateID, 0, lDescriptionTypeID, 0, "Description")
+
+            Dim sFile As String = Path.Combine(NewFolder("Import"), "products.csv")
+            File.WriteAllText(sFile, "Product Code,Description" & vbCrLf & "P100,Pallet wrap" & vbCrLf & "P200,Carton tape" & vbCrLf)
+            Using typImport As New DBStructure.clsImport(enumImportGenDestinationType.ProductData, gtypConnection)
+                typImport.TemplateID = lTemplateID
+                Assert.True(typImport.LoadInputFile(sFile))
+                Assert.True(typImport.ProcessImportedTable(New LANTAVIAGrid.XtraDBGridView))
+                Assert.True(typImport.SaveImportedTable(True), gchlHandler.GetMessageHistory())
+            End Using
+            Assert.Equal({"P100 Pallet wrap", "P200 Carton tape"}, .GetDataSet("SELECT [Code], [ShortDescription] FROM [Product] ORDER BY [Code]").Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString & " " & r(1).ToString))
+        End With
+    End Sub
+
+    <Fact>
+    Public Sub RecipientCreatedInvoice_IsPrintedToAPdfOfAPageAnInvoiceLine()
+        With gtypConnection.dbcConnector
+            Assert.True(.ExecSQL("INSERT INTO [Creditor] ([Code], [Name]) VALUES ('C7', 'Linehaul Partners')"))
+            Assert.True(.ExecSQL("INSERT INTO [FMS_CreditorInvoice] ([CreditorID], [InvoiceNo], [InvoiceDate]) VALUES (@Creditor, 'RCTI-7', '2026-03-31')", New Hashtable From {{"@Creditor", .Identity}}))
+            Dim lInvoiceID As Long = .Identity
+            For Each sLine As String In {"Linehaul March", "Fuel levy"}
+                Assert.True(.ExecSQL("INSERT INTO [FMS_CreditorInvoiceDist] ([CreditorInvoiceID], [Description], [Amount]) VALUES (@Invoice, @Line, 100)", New Hashtable From {{"@Invoice", lInvoiceID}, {"@Line", sLine}}))
+            Next
+            Dim sFile As String = Path.Combine(NewFolder("Print"), "RCTI-7.pdf")
+
+            Assert.True(DBStructure.clsCreditorInvoice.PrintInvoiceToPDF(lInvoiceID, sFile, gtypConnection), gchlHandler.GetMessageHistory())
+            Assert.Equal(2, PdfSharp.Pdf.IO.PdfReader.Open(sFile, PdfSharp.Pdf.IO.PdfDocumentOpenMode.Import).PageCount)
+        End With
+    End Sub
+
+    <Fact>
+    Public Sub RemittanceForm_IsPrintedToAPdfHoldingItsRows()
+        With gtypConnection.dbcConnector
+            ' The data wizard's view, and the form screens' rows: the report item, its form (a table
+            ' data source over the view, in the report stand-in's layout) and its format, to a PDF file.
+            Assert.True(.ExecSQL("CREATE VIEW [_ivRemittanceLines] AS SELECT [ID], [Description], [Amount] FROM [FMS_CreditorInvoiceDist]"))
+            For Each sLine As String In {"Linehaul March", "Fuel levy"}
+                Assert.True(.ExecSQL("INSERT INTO [FMS_CreditorInvoiceDist] ([CreditorInvoiceID], [Description], [Amount]) VALUES (1, @Line, 250)", New Hashtable From {{"@Line", sLine}}))
+            Next
+            Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [NumField1]) VALUES ('LANTAVIA_FORMS_REPORT_ITEM', 'REMITTANCE', @Item)", New Hashtable From {{"@Item", CInt(enumLANTAVIAFormsReportItem.Fin_CreditorPayment_Remittance)}}))
+            Dim lItemID As Long = .Identity
+            Dim sLayout As String = "<XtraReport><SqlDataSource Name=""Remittance""><Query Name=""Lines""/></SqlDataSource><PageHeaderBand><XRLabel Text=""Remittance advice""/></PageHeaderBand><DetailBand><XRLabel Text=""[Description]""/></DetailBand></XtraReport>"
+            Assert.True(.ExecSQL("INSERT INTO [MELNEREX_Form] ([Name], [Code], [ReportLayout], [DataSourceTypeID], [DataSourceName], [ReportItemID]) VALUES ('Remittance', 'REMITTANCE', @Layout, @SourceType, 'RemittanceLines', @Item)",
+                                 New Hashtable From {{"@Layout", Text.Encoding.UTF8.GetBytes(sLayout)}, {"@SourceType", Scalar("SELECT [ID] FROM [Param] WHERE [Param] = 'MELNEREX_INPUT_DATASOURCE_TYPE' AND [NumField1] = 12")}, {"@Item", lItemID}}))
+            Dim lFormID As Long = .Identity
+            Assert.True(.ExecSQL("INSERT INTO [FormsReportFormat] ([ReportItemID], [UseReportFormatID], [MELNEREXFormID], [DefaultOutputTypeID]) VALUES (@Item, @Format, @Form, @Output)",
+                                 New Hashtable From {{"@Item", lItemID}, {"@Format", Scalar("SELECT [ID] FROM [Param] WHERE [Param] = 'LANTAVIA_FORMS_REPORT_FORMAT' AND [NumField1] = 11")}, {"@Form", lFormID},
+                                                     {"@Output", Scalar("SELECT [ID] FROM [Param] WHERE [Param] = 'LANTAVIA_FORMS_REPORT_DESTINATION' AND [NumField1] = 4")}}))
+        End With
+        Dim sFile As String = Path.Combine(NewFolder("Forms"), "Remittance.pdf")
+
+        Using typForms As New DBStructure.clsLANTAVIAForms(gtypConnection, enumLANTAVIAFormsReportItem.Fin_CreditorPayment_Remittance)
+            typForms.ReportFilename = sFile
+            Assert.True(typForms.Print(), gchlHandler.GetMessageHistory())
+        End Using
+        Dim sPdf As String = File.ReadAllText(sFile)
+        Assert.Contains("(Remittance advice)", sPdf)
+        Assert.Contains("Linehaul March", sPdf)
+        Assert.Contains("Fuel levy", sPdf)
     End Sub
 
 End Class
