@@ -211,9 +211,10 @@ Public MustInherit Class clsDBConnector
     End Function
 
     Public Function GetDataView(ByVal sSQL As String, Optional ByVal htParameters As Hashtable = Nothing) As DataView Implements IDatabaseInterface.GetDataView
-        Dim dtbData As DataTable = GetDataTable(sSQL, htParameters)
-        If dtbData Is Nothing Then Return Nothing
-        Return dtbData.DefaultView
+        ' The view's table stays in its DataSet: callers read dtv.Table.DataSet.
+        Dim dtsData As DataSet = GetDataSet(sSQL, "Table", htParameters)
+        If dtsData Is Nothing OrElse dtsData.Tables.Count = 0 Then Return Nothing
+        Return dtsData.Tables(0).DefaultView
     End Function
 
     ''' <summary>

@@ -318,7 +318,7 @@ Public Class WarehouseJobTests
         Assert.Equal({10D, 10D, 10D}, Stock())
     End Sub
 
-    <Fact(Skip:="Waits for DBConnector's GetDataView to keep its table in its DataSet, which PopulateSuggestedBins reads (dtvBatchBins.Table.DataSet)")>
+    <Fact>
     Public Sub APutAwayOfTheReceiptBinIsFilledWithItsStockAndSuggestedBins()
         Assert.True(Adjust(15))
         Dim lBin2 As Long = NewBin("A-02")
