@@ -439,7 +439,7 @@ Partial Public Class clsCustomerOrder
             ' cancelling transactions. Despatched orders first roll back commitments against the
             ' despatch bin and then get cancelling transactions. Every other status only rolls
             ' back commitments.
-            Select Case Val(clsCustomerOrderPhysicalStatusVariables.GetStatus(typCustomerOrder.OperationalStatusID, ReturnTypes.ID, typConnection))
+            Select Case Val(clsCustomerOrderPhysicalStatusVariables.GetStatus(typCustomerOrder.OperationalStatusID, ReturnTypes.NumField1, typConnection))
                 Case eCustOrdPhysicalStatus.Order_Picked, eCustOrdPhysicalStatus.Picking, eCustOrdPhysicalStatus.AwaitingPicking
                     If bOK Then bOK = CreateCancellingTransactions(typCustomerOrder, dsCustomerOrderLines, False, typConnection, lCancelledPhysStatusID)
 
