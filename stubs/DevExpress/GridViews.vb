@@ -452,7 +452,9 @@ Namespace DevExpress.XtraGrid.Views.Base
 
         Public Property FocusedColumn As GridColumn
             Get
-                Return _focusedColumn
+                ' A focused column dropped when it was hidden or taken out of the view gives way to the column of the grid's current cell.
+                Dim g = InnerGrid
+                Return If(_focusedColumn, If(g?.CurrentCell Is Nothing, Nothing, ColumnOfGridColumn(g.CurrentCell.ColumnIndex)))
             End Get
             Set(value As GridColumn)
                 SetFocusedColumnInternal(value)
@@ -753,10 +755,8 @@ Namespace DevExpress.XtraGrid.Views.Base
             Finally
                 _syncing -= 1
             End Try
-            ' A focused column hidden or taken out of the view gives way to the column of the grid's current cell.
             If _focusedColumn IsNot Nothing AndAlso Not (_focusedColumn.Visible AndAlso _columns.Contains(_focusedColumn)) Then _focusedColumn = Nothing
             MoveGridCurrent()
-            If _focusedColumn Is Nothing AndAlso _focusedRow >= 0 AndAlso g.CurrentCell IsNot Nothing Then SetFocusedColumnInternal(ColumnOfGridColumn(g.CurrentCell.ColumnIndex))
         End Sub
 
         Private Shared Function HasField(ByVal lst As IList, ByVal sField As String) As Boolean

@@ -1,0 +1,225 @@
+Imports Client
+Imports LANTAVIA.Enums
+
+''' <summary>
+''' What the screens show and take, read from the grids on the screen (the DataGridView's cells)
+''' and typed into them as a user does, each screen opened through the client's menu on a new
+''' stand-in database (ScreenTestN) with the seed user logged in.
+''' </summary>
+Public Class ScreenTests
+    Implements IDisposable
+
+    Private ReadOnly _sFolder As String = AppDomain.CurrentDomain.BaseDirectory
+    Private ReadOnly _frmMain As frmMenu
+
+    Private Shared _iTest As Integer
+
+    Public Sub New()
+        Environment.CurrentDirectory = _sFolder
+        _iTest += 1
+        Dim sDatabase As String = "ScreenTest" & _iTest
+        For Each sFile As String In {".sqlite", ".sqlite-wal", ".sqlite-shm"}
+            File.Delete(Path.Combine(_sFolder, sDatabase & sFile))
+        Next
+        Dim typServerInfo As New IniFile.cls_ServerInfo
+        typServerInfo.Databases.Add(New IniFile.cls_Database With {.ClientIPAddress = "127.0.0.1", .DatabaseName = sDatabase})
+        Assert.True(New IniFile.Processor(New CentralHandlerLibrary.Handler("Test", True, 0, False, "", "")).WriteIniFile(typServerInfo))
+        Assert.True(Mod_Start.Initialise())
+        gchlHandler.SuppressMessages = True
+        Assert.True(gsecSecurity.Login("admin", "admin", False))
+        _frmMain = New frmMenu
+        gchlHandler.ApplicationObject = _frmMain
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each frmOpen As Form In Application.OpenForms.Cast(Of Form).ToList
+            frmOpen.Dispose()
+        Next
+        _frmMain.Dispose()
+        gchlHandler.DatabaseObject.CloseDatabase()
+    End Sub
+
+    ''' <summary>The menu's screen, set up by actSetup as its caller would, then shown.</summary>
+    Private Function Open(Of T As Form)(ByVal sMenuName As String, Optional ByVal actSetup As Action(Of T) = Nothing) As T
+        Dim frmScreen As T = CType(_frmMain.GetMenuForm(sMenuName, False), T)
+        If actSetup IsNot Nothing Then actSetup(frmScreen)
+        frmScreen.Show()
+        Application.DoEvents()
+        gchlHandler.GetMessageHistory()
+        Return frmScreen
+    End Function
+
+    Private Shared Function Ctl(Of T As Control)(ByVal frmForm As Form, ByVal sName As String) As T
+        Return CType(frmForm.Controls.Find(sName, True)(0), T)
+    End Function
+
+    Private Shared Function Exec(ByVal sSQL As String, Optional ByVal htbParams As Hashtable = Nothing) As Long
+        With gtypConnection.dbcConnector
+            If htbParams Is Nothing Then Assert.True(.ExecSQL(sSQL)) Else Assert.True(.ExecSQL(sSQL, htbParams))
+            Return CLng(.GetDataSet("SELECT MAX([ID]) FROM [Param]").Tables(0).Rows(0)(0))
+        End With
+    End Function
+
+    ''' <summary>The DataGridView that shows a grid control's rows.</summary>
+    Private Shared Function Cells(ByVal frmForm As Form, ByVal sGrid As String) As DataGridView
+        Return Ctl(Of Control)(frmForm, sGrid).Controls.OfType(Of DataGridView).Single
+    End Function
+
+    ''' <summary>Each row the grid shows, its cells' displayed texts joined by "|".</summary>
+    Private Shared Function Shown(ByVal frmForm As Form, ByVal sGrid As String) As List(Of String)
+        Return Cells(frmForm, sGrid).Rows.Cast(Of DataGridViewRow).Select(Function(r) String.Join("|", r.Cells.Cast(Of DataGridViewCell).Select(Function(c) Convert.ToString(c.FormattedValue)))).ToList
+    End Function
+
+    Private Shared Function Headers(ByVal frmForm As Form, ByVal sGrid As String) As List(Of String)
+        Return Cells(frmForm, sGrid).Columns.Cast(Of DataGridViewColumn).Select(Function(c) c.HeaderText).ToList
+    End Function
+
+    ''' <summary>Types sText into a cell of the grid, as a user does.</summary>
+    Private Shared Sub Type(ByVal frmForm As Form, ByVal sGrid As String, ByVal iRow As Integer, ByVal sColumn As String, ByVal sText As String)
+        Dim dgvGrid As DataGridView = Cells(frmForm, sGrid)
+        dgvGrid.CurrentCell = dgvGrid.Rows(iRow).Cells(dgvGrid.Columns.Cast(Of DataGridViewColumn).Single(Function(c) c.HeaderText = sColumn).Index)
+        dgvGrid.BeginEdit(True)
+        dgvGrid.EditingControl.Text = sText
+        dgvGrid.NotifyCurrentCellDirty(True)
+        dgvGrid.EndEdit()
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>Runs actOpen with the messages shown, closing each box (or dialog) that opens meanwhile.</summary>
+    Private Shared Sub WithBoxClosed(ByVal actOpen As Action)
+        gchlHandler.SuppressMessages = False
+        Using tmrPoll As New Timer With {.Interval = 100}
+            AddHandler tmrPoll.Tick, Sub()
+                                         Dim frmBox As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(f) f.Modal AndAlso f.Visible)
+                                         If frmBox IsNot Nothing Then frmBox.Close()
+                                     End Sub
+            tmrPoll.Start()
+            actOpen()
+            tmrPoll.Stop()
+        End Using
+        gchlHandler.SuppressMessages = True
+    End Sub
+
+    <Fact>
+    Public Sub Grids_ShowTheRowsTheirScreensLoad_AndTakeANewLine()
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [PriceLevel] ([Code], [Description], [DiscountLevel], [DefaultDiscount], [MarkUpPercent]) VALUES ('RETAIL', 'Retail', 1, 0, 0), ('TRADE', 'Trade', 2, 10, 5)"))
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID]) VALUES ('CONTRACT', 'Contract price', 1, 1), ('LEVEL', 'Price level', 2, 2)"))
+        Dim frmLevels As DBStructure.frmPriceLevel = Open(Of DBStructure.frmPriceLevel)("mnupricelevel")
+        Assert.Equal({"RETAIL|Retail|1|0.00|0.00", "TRADE|Trade|2|10.00|5.00", "||||"}, Shown(frmLevels, "grdPriceLevel"))
+        Type(frmLevels, "grdPriceLevel", 2, "Description", "Wholesale")
+        Type(frmLevels, "grdPriceLevel", 2, "Code", "WHOLE")
+        Type(frmLevels, "grdPriceLevel", 2, "Level", "3")
+        Assert.Equal({"WHOLE|Wholesale|3||", "||||"}, Shown(frmLevels, "grdPriceLevel").Skip(2))
+        Assert.Equal({"CONTRACT|Contract price|1", "LEVEL|Price level|2"}, Shown(Open(Of DBStructure.frmPricingMethodPriority)("mnupricingmethodpriority_edit"), "grdPricingMethodPriority"))
+        Assert.Equal({"0||0", "1||0", "2||0"}, Shown(Open(Of DBStructure.frmRounding)("mnurounding"), "grdRounding").Take(3))
+    End Sub
+
+    <Fact>
+    Public Sub ProductPriceLevels_GridTakesItsColumnStyles_AndAPriceTypedInAnotherRow()
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [PriceLevel] ([Code], [Description], [DiscountLevel]) VALUES ('RETAIL', 'Retail', 1)"))
+        Dim lUnitID As Long = Exec("INSERT INTO [Param] ([Param], [Code], [Description]) VALUES ('UNIT_OF_MEASURE', 'EA', 'Each')")
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [Product] ([PrincipalID], [Code], [LongDescription], [Sales_UOMID]) VALUES (@Principal, 'PROD1', 'First product', @Unit), (@Principal, 'PROD2', 'Second product', @Unit)",
+                                                        New Hashtable From {{"@Unit", lUnitID}, {"@Principal", CLng(e_IMS_PrincipalID.IMS_PrincipalID)}}))
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [ProdAltUOM] ([ProductID], [UOMID], [ConversionQty], [Saleable]) SELECT [ID], @Unit, 1, 1 FROM [Product]", New Hashtable From {{"@Unit", lUnitID}}))
+        Dim frmLevels As DBStructure.frmProductPriceLevels = Open(Of DBStructure.frmProductPriceLevels)("mnuproductpricelevels_entry")
+        Ctl(Of Button)(frmLevels, "btnListProducts").PerformClick()
+        Application.DoEvents()
+        Assert.Equal({"Product Code", "Product Description", "Product Group", "Unit", "Effective Date", "Last Cost", "Std Cost", "RETAIL"}, Headers(frmLevels, "grdPriceLevel"))
+        Type(frmLevels, "grdPriceLevel", 1, "RETAIL", "9.95")
+        Assert.Equal({"PROD1|First product||EA||0.000000|0.000000|0.000000", "PROD2|Second product||EA||0.000000|0.000000|9.950000"}, Shown(frmLevels, "grdPriceLevel"))
+    End Sub
+
+    <Fact>
+    Public Sub PromotionPrice_CustomerGridTakesACode_AndTheDiscountTabHasItsHeading()
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [Debtor] ([DebtorNo], [DebtorName]) VALUES ('CUST1', 'First customer')"))
+        Dim frmPromotion As DBStructure.frmPromotionPrice = Open(Of DBStructure.frmPromotionPrice)("mnupromotionprice")
+        CType(Ctl(Of Control)(frmPromotion, "rdoMultiCustomer"), Object).Checked = True
+        Type(frmPromotion, "grdCustomers", 0, "CustomerCode", "CUST1")
+        Assert.Equal("", gchlHandler.GetMessageHistory())
+        Assert.Equal("CUST1|First customer|||", Shown(frmPromotion, "grdCustomers")(0))
+        Dim tabDetails As TabControl = Ctl(Of TabControl)(frmPromotion, "tabDetails")
+        Assert.True(tabDetails.GetTabRect(1).Height > 0)
+    End Sub
+
+    <Fact>
+    Public Sub User_TypedWarehouseIsLookedUp_AndANewLineOffered()
+        Dim lGroupID As Long = Exec("INSERT INTO [Param] ([Param], [Code], [Description]) VALUES ('CLIENT_PREFERENCES_GROUPNAME', 'USER', 'Users')")
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [ClientPreferences] ([GroupNameID], [FieldName], [DefaultID]) SELECT @Group, 'SHOW_WAREHOUSE_RESTRICTION', [ID] FROM [Param] WHERE [Param] = 'YESNO' AND [Code] = 'Yes'", New Hashtable From {{"@Group", lGroupID}}))
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES ('MAIN', 'Main store')"))
+        Dim frmUser As BrataTec.frmUser = Open(Of BrataTec.frmUser)("mnuadduser")
+        Ctl(Of CheckBox)(frmUser, "chkRestrictWarehouses").Checked = True
+        Type(frmUser, "grdWarehouses", 0, "Warehouse", "MAIN")
+        Assert.Equal("", gchlHandler.GetMessageHistory())
+        Assert.Equal({"MAIN|Main store", "|"}, Shown(frmUser, "grdWarehouses"))
+        ' The current cell stays one of the grid's own (Mono's DataGridView repaints it when the grid loses the focus).
+        Assert.Same(Cells(frmUser, "grdWarehouses"), Cells(frmUser, "grdWarehouses").CurrentCell.DataGridView)
+    End Sub
+
+    <Fact>
+    Public Sub Screens_KeepWhatWasTypedWhenABoxOrDialogShows()
+        Dim frmGroup As Form = Open(Of BrataTec.frmUserGroup)("mnuusergroup_entry")
+        Ctl(Of Control)(frmGroup, "txtDescription").Text = "Clerks"
+        WithBoxClosed(Sub() Ctl(Of Button)(frmGroup, "btnSave").PerformClick())
+        Assert.Equal("Clerks", Ctl(Of Control)(frmGroup, "txtDescription").Text)
+
+        Dim frmFunctions As Form = Open(Of BrataTec.frmFunction)("mnufunction_edit")
+        Dim mnuAdd As ToolStripItem = Ctl(Of Control)(frmFunctions, "trvFunctions").ContextMenuStrip.Items(0)
+        Dim tmrFill As New Timer With {.Interval = 50}
+        AddHandler tmrFill.Tick, Sub()
+                                     Dim frmItem As BrataTec.frmFunctionItem = Application.OpenForms.OfType(Of BrataTec.frmFunctionItem).FirstOrDefault
+                                     If frmItem Is Nothing OrElse Not frmItem.Visible Then Exit Sub
+                                     tmrFill.Stop()
+                                     Ctl(Of Control)(frmItem, "txtName").Text = "mnuStockCount"
+                                     Ctl(Of Control)(frmItem, "txtTitle").Text = "Stock Count"
+                                     Ctl(Of Control)(frmItem, "txtNotes").Text = "new function"
+                                     Ctl(Of ComboBox)(frmItem, "cmbType").SelectedIndex = 0
+                                     Ctl(Of Button)(frmItem, "btnSave").PerformClick()
+                                 End Sub
+        tmrFill.Start()
+        mnuAdd.PerformClick()
+        ' A second dialog, left without saving, shows and closes before the functions are saved.
+        WithBoxClosed(Sub() mnuAdd.PerformClick())
+        Assert.Equal(1, CType(Ctl(Of Control)(frmFunctions, "trvFunctions"), Object).Nodes.Count)
+    End Sub
+
+    <Fact>
+    Public Sub UserGroup_ReopenedShowsItsName()
+        Dim frmEntry As Form = Open(Of BrataTec.frmUserGroup)("mnuusergroup_entry")
+        Ctl(Of Control)(frmEntry, "txtGroupName").Text = "CLERKS"
+        Ctl(Of Control)(frmEntry, "txtDescription").Text = "Clerks"
+        Ctl(Of Button)(frmEntry, "btnSave").PerformClick()
+        Dim lGroupID As Long = CLng(gtypConnection.dbcConnector.GetDataSet("SELECT [ID] FROM [UserGroup]").Tables(0).Rows(0)(0))
+        Dim frmGroup As Form = Open(Of BrataTec.frmUserGroup)("mnuusergroup_edit", Sub(frm) frm.UserGroup = New LANTAVIA.Entities.TB_UserGroup With {.ID = lGroupID})
+        Assert.Equal("CLERKS", Ctl(Of Control)(frmGroup, "txtGroupName").Text)
+    End Sub
+
+    <Fact>
+    Public Sub Pricing_QuantityBreaksKeepTheOrderTheyAreTypedIn()
+        Dim lEnumID As Long = Exec("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', @Enum, 'Customer', @Enum, 'Customer')",
+                                   New Hashtable From {{"@Enum", CInt(enumPricingTableType.Debtor)}})
+        Dim lTableID As Long = Exec("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PRICING_TABLE', 'DEBTOR', 'Customer', @Enum)", New Hashtable From {{"@Enum", lEnumID}})
+        Dim lCodeID As Long = Exec("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [FlagField1], [TextField3]) VALUES ('PRICING_CODE', 'CUSTRATE', 'Customer rate', @Table, 1, @Type)",
+                                   New Hashtable From {{"@Table", lTableID}, {"@Type", CInt(enumPricingType.TMS_Pricing)}})
+        Dim frmPricing As DBStructure.frmPricing = Open(Of DBStructure.frmPricing)("mnupricing_entry")
+        Ctl(Of LANTAVIA_DX_Controls.LANTAVIA_DX_Textbox_Advanced)(frmPricing, "txtPricingCode").PopulateDetails(lCodeID)
+        Type(frmPricing, "grdQtyBreak", 0, "QtyFrom", "1")
+        Type(frmPricing, "grdQtyBreak", 1, "QtyFrom", "10")
+        Assert.Equal({"1|10||", "10|||", "|||"}, Shown(frmPricing, "grdQtyBreak"))
+    End Sub
+
+    <Fact>
+    Public Sub PricingListing_ShowsItsAmountsInTheLanguagesFormat()
+        Dim lEnumID As Long = Exec("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', @Enum, 'Customer', @Enum, 'Customer')",
+                                   New Hashtable From {{"@Enum", CInt(enumPricingTableType.Debtor)}})
+        Dim lTableID As Long = Exec("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PRICING_TABLE', 'DEBTOR', 'Customer', @Enum)", New Hashtable From {{"@Enum", lEnumID}})
+        Dim lCodeID As Long = Exec("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [FlagField1], [TextField3]) VALUES ('PRICING_CODE', 'CUSTRATE', 'Customer rate', @Table, 1, @Type)",
+                                   New Hashtable From {{"@Table", lTableID}, {"@Type", CInt(enumPricingType.TMS_Pricing)}})
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [Debtor] ([DebtorNo], [DebtorName]) VALUES ('CUST1', 'First customer')"))
+        Dim htbKeys As New Hashtable From {{"@Code", lCodeID}, {"@Table", lTableID}, {"@Type", CInt(enumPricingType.TMS_Pricing)}, {"@Date", Today.AddDays(-1)}}
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [PricingHeader] ([PricingCodeID], [PricingTableTypeID_1], [PricingTableID_1], [PricingTypeID]) SELECT @Code, @Table, [ID], @Type FROM [Debtor]", htbKeys))
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [PricingEffectiveDate] ([PricingHeaderID], [EffectiveDate], [FixedValue]) SELECT [ID], @Date, 12.5 FROM [PricingHeader]", htbKeys))
+        Dim frmListing As DBStructure.frmPricing_Listing = Open(Of DBStructure.frmPricing_Listing)("mnupricing_listing")
+        Assert.Equal({"CUST1|First customer|0.00|||"}, Shown(frmListing, "grdTables"))
+    End Sub
+
+End Class
