@@ -74,14 +74,15 @@ Public Class ScreenTests
         Return Cells(frmForm, sGrid).Columns.Cast(Of DataGridViewColumn).Select(Function(c) c.HeaderText).ToList
     End Function
 
-    ''' <summary>Types sText into a cell of the grid, as a user does.</summary>
-    Private Shared Sub Type(ByVal frmForm As Form, ByVal sGrid As String, ByVal iRow As Integer, ByVal sColumn As String, ByVal sText As String)
+    ''' <summary>Types sText into a cell of the grid, as a user does; with bMoveOn the next cell of the row takes the focus (Enter).</summary>
+    Private Shared Sub Type(ByVal frmForm As Form, ByVal sGrid As String, ByVal iRow As Integer, ByVal sColumn As String, ByVal sText As String, Optional ByVal bMoveOn As Boolean = False)
         Dim dgvGrid As DataGridView = Cells(frmForm, sGrid)
-        dgvGrid.CurrentCell = dgvGrid.Rows(iRow).Cells(dgvGrid.Columns.Cast(Of DataGridViewColumn).Single(Function(c) c.HeaderText = sColumn).Index)
+        Dim iColumn As Integer = dgvGrid.Columns.Cast(Of DataGridViewColumn).Single(Function(c) c.HeaderText = sColumn).Index
+        dgvGrid.CurrentCell = dgvGrid.Rows(iRow).Cells(iColumn)
         dgvGrid.BeginEdit(True)
         dgvGrid.EditingControl.Text = sText
         dgvGrid.NotifyCurrentCellDirty(True)
-        dgvGrid.EndEdit()
+        If bMoveOn Then dgvGrid.CurrentCell = dgvGrid.Rows(iRow).Cells(iColumn + 1) Else dgvGrid.EndEdit()
         Application.DoEvents()
     End Sub
 
@@ -148,7 +149,7 @@ Public Class ScreenTests
         Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES ('MAIN', 'Main store')"))
         Dim frmUser As BrataTec.frmUser = Open(Of BrataTec.frmUser)("mnuadduser")
         Ctl(Of CheckBox)(frmUser, "chkRestrictWarehouses").Checked = True
-        Type(frmUser, "grdWarehouses", 0, "Warehouse", "MAIN")
+        Type(frmUser, "grdWarehouses", 0, "Warehouse", "MAIN", True)
         Assert.Equal("", gchlHandler.GetMessageHistory())
         Assert.Equal({"MAIN|Main store", "|"}, Shown(frmUser, "grdWarehouses"))
         ' The current cell stays one of the grid's own (Mono's DataGridView repaints it when the grid loses the focus).
