@@ -425,7 +425,7 @@ Namespace DevExpress.XtraGrid.Columns
                 Return _allowEdit
             End Get
             Set(value As Boolean)
-                _allowEdit = value : Owner?.Changed()
+                _allowEdit = value : Owner?.ReadOnlyChanged()
             End Set
         End Property
         Public Property [ReadOnly] As Boolean
@@ -433,7 +433,7 @@ Namespace DevExpress.XtraGrid.Columns
                 Return _readOnly
             End Get
             Set(value As Boolean)
-                _readOnly = value : Owner?.Changed()
+                _readOnly = value : Owner?.ReadOnlyChanged()
             End Set
         End Property
         Friend Property AllowFocus As Boolean
@@ -476,6 +476,10 @@ Namespace DevExpress.XtraGrid.Columns
 
         Friend Sub Changed()
             If View IsNot Nothing Then View.ColumnsChanged()
+        End Sub
+        ''' <summary>A column made read-only or editable keeps the grid's rows and current cell: screens change it as the focus moves.</summary>
+        Friend Sub ReadOnlyChanged()
+            If View IsNot Nothing Then View.ColumnReadOnlyChanged(Me)
         End Sub
 
         Public Property Name As String = ""

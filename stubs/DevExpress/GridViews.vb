@@ -587,6 +587,12 @@ Namespace DevExpress.XtraGrid.Views.Base
             BuildGridColumns()
         End Sub
 
+        Friend Sub ColumnReadOnlyChanged(ByVal col As GridColumn)
+            Dim i = IndexOfGridColumn(col)
+            If i < 0 OrElse _update > 0 Then ColumnsChanged() : Exit Sub
+            InnerGrid.Columns(i).ReadOnly = Not (_optionsBehavior.Editable AndAlso Not _optionsBehavior.ReadOnly) OrElse col.ReadOnly OrElse Not col.OptionsColumn.AllowFocus
+        End Sub
+
         Protected Overridable Sub ApplyViewOptions(ByVal g As DataGridView)
             g.MultiSelect = _optionsSelection.MultiSelect
         End Sub

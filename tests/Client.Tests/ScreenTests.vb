@@ -78,7 +78,12 @@ Public Class ScreenTests
     Private Shared Sub Type(ByVal frmForm As Form, ByVal sGrid As String, ByVal iRow As Integer, ByVal sColumn As String, ByVal sText As String, Optional ByVal bMoveOn As Boolean = False)
         Dim dgvGrid As DataGridView = Cells(frmForm, sGrid)
         Dim iColumn As Integer = dgvGrid.Columns.Cast(Of DataGridViewColumn).Single(Function(c) c.HeaderText = sColumn).Index
-        dgvGrid.CurrentCell = dgvGrid.Rows(iRow).Cells(iColumn)
+        ' The user's click on the cell.
+        Dim rctCell As Drawing.Rectangle = dgvGrid.GetCellDisplayRectangle(iColumn, iRow, False)
+        Dim mseClick As New MouseEventArgs(MouseButtons.Left, 1, rctCell.X + 2, rctCell.Y + 2, 0)
+        For Each sEvent As String In {"OnMouseDown", "OnMouseUp"}
+            GetType(DataGridView).GetMethod(sEvent, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(dgvGrid, {mseClick})
+        Next
         dgvGrid.BeginEdit(True)
         dgvGrid.EditingControl.Text = sText
         dgvGrid.NotifyCurrentCellDirty(True)
@@ -110,7 +115,9 @@ Public Class ScreenTests
         Type(frmLevels, "grdPriceLevel", 2, "Description", "Wholesale")
         Type(frmLevels, "grdPriceLevel", 2, "Code", "WHOLE")
         Type(frmLevels, "grdPriceLevel", 2, "Level", "3")
-        Assert.Equal({"WHOLE|Wholesale|3||", "||||"}, Shown(frmLevels, "grdPriceLevel").Skip(2))
+        Type(frmLevels, "grdPriceLevel", 2, "Markup Percent", "5")
+        Type(frmLevels, "grdPriceLevel", 2, "Default Discount", "4")
+        Assert.Equal({"WHOLE|Wholesale|3|4.00|5.00", "||||"}, Shown(frmLevels, "grdPriceLevel").Skip(2))
         Assert.Equal({"CONTRACT|Contract price|1", "LEVEL|Price level|2"}, Shown(Open(Of DBStructure.frmPricingMethodPriority)("mnupricingmethodpriority_edit"), "grdPricingMethodPriority"))
         Assert.Equal({"0||0", "1||0", "2||0"}, Shown(Open(Of DBStructure.frmRounding)("mnurounding"), "grdRounding").Take(3))
     End Sub
