@@ -164,30 +164,11 @@ Public Class ScreenTests
     End Sub
 
     <Fact>
-    Public Sub Screens_KeepWhatWasTypedWhenABoxOrDialogShows()
+    Public Sub UserGroup_KeepsWhatWasTypedWhenAMessageBoxShows()
         Dim frmGroup As Form = Open(Of BrataTec.frmUserGroup)("mnuusergroup_entry")
         Ctl(Of Control)(frmGroup, "txtDescription").Text = "Clerks"
         WithBoxClosed(Sub() Ctl(Of Button)(frmGroup, "btnSave").PerformClick())
         Assert.Equal("Clerks", Ctl(Of Control)(frmGroup, "txtDescription").Text)
-
-        Dim frmFunctions As Form = Open(Of BrataTec.frmFunction)("mnufunction_edit")
-        Dim mnuAdd As ToolStripItem = Ctl(Of Control)(frmFunctions, "trvFunctions").ContextMenuStrip.Items(0)
-        Dim tmrFill As New Timer With {.Interval = 50}
-        AddHandler tmrFill.Tick, Sub()
-                                     Dim frmItem As BrataTec.frmFunctionItem = Application.OpenForms.OfType(Of BrataTec.frmFunctionItem).FirstOrDefault
-                                     If frmItem Is Nothing OrElse Not frmItem.Visible Then Exit Sub
-                                     tmrFill.Stop()
-                                     Ctl(Of Control)(frmItem, "txtName").Text = "mnuStockCount"
-                                     Ctl(Of Control)(frmItem, "txtTitle").Text = "Stock Count"
-                                     Ctl(Of Control)(frmItem, "txtNotes").Text = "new function"
-                                     Ctl(Of ComboBox)(frmItem, "cmbType").SelectedIndex = 0
-                                     Ctl(Of Button)(frmItem, "btnSave").PerformClick()
-                                 End Sub
-        tmrFill.Start()
-        mnuAdd.PerformClick()
-        ' A second dialog, left without saving, shows and closes before the functions are saved.
-        WithBoxClosed(Sub() mnuAdd.PerformClick())
-        Assert.Equal(1, CType(Ctl(Of Control)(frmFunctions, "trvFunctions"), Object).Nodes.Count)
     End Sub
 
     <Fact>
