@@ -8873,6 +8873,7 @@ CREATE TABLE [ServerStockOrderReceiptBatches] (
     [SerialBatch] nvarchar(255) NULL,
     [QtyOrdered] decimal(18,6) NULL DEFAULT 0,
     [QtyReceived] decimal(18,6) NULL DEFAULT 0,
+    [SOHQtyReceived] decimal(18,6) NULL DEFAULT 0,
     [UOMID] bigint NULL DEFAULT 0,
     [GradeID] bigint NULL DEFAULT 0,
     [UseByDate] datetime NULL,
@@ -8979,6 +8980,89 @@ CREATE TABLE [ServerLabelVerification] (
     [BulkSlipID] bigint NULL DEFAULT 0,
     [ShortLabelVerifyFlag] int NULL DEFAULT 0
 )
+GO
+
+-- Warehouse: the number series and grid queries that 004's warehouse classes read.
+-- Number series (clsCommonFunctions.GenerateNumber): NumField1 the length, NumField2 the first
+-- number, TextField1/TextField2 the table and column, TextField3 the prefix.
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3], [TextField4]) VALUES ('AUTO_NUMBER', 'STOCK_PUTAWAY', 'Put-away number', 6, 1, 'WMS_PutAway', 'PutAwayNo', 'PA', '')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3], [TextField4]) VALUES ('AUTO_NUMBER', 'CUSTOMER_ORDER', 'Customer order number', 8, 1, 'CustomerOrder', 'OrderNo', 'CO', '')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3], [TextField4]) VALUES ('AUTO_NUMBER', 'CUSTOMER_ORDER_BULK_SLIP', 'Customer order bulk pick slip', 6, 1, 'CustomerOrderBulkSlip', 'SlipNumber', 'BP', '')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3], [TextField4]) VALUES ('AUTO_NUMBER', 'STOCK_MOVEMENT', 'Stock movement number', 8, 1, 'StockMovement', 'StockMovementNo', 'SM', '')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3], [TextField4]) VALUES ('AUTO_NUMBER', 'PRODUCT', 'Product code', 6, 1, 'Product', 'Code', '', '')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3], [TextField4]) VALUES ('AUTO_NUMBER', 'PRODUCT_STYLE', 'Product style code', 6, 1, 'ProductStyle', 'Code', '', '')
+-- Put-away (clsPutAway, clsPutAwayLine, clsPutAwayBatchBin). grdStockPutAwayGet: the free stock
+-- of the put-away's bin, one row a batch; %JoinStockLevels% adds WHEN branches for a job's,
+-- batch card's or order's quantity, %InnerJoins% the joins that limit the stock to them,
+-- %Generate_Where% " AND ..." filters on principal, product group and product.
+INSERT INTO [SQL_Statements] ([Name], [SQL_Statement], [Order_By]) VALUES ('grdStockPutAwayGet',
+ 'SELECT * FROM (SELECT 0 AS [ID], 0 AS [PutAwayID], [WMS_ProdWHBatchBin].[ID] AS [ProdWHBatchBinID], [WMS_ProdWHBatchBin].[PrincipalID], [WMS_ProdWHBatchBin].[ProductID],
+ [Product].[Code] AS [ProductCode], [Product].[ShortDescription] AS [ProductDesc], [Product].[ProductGroupID], [WMS_ProdWHBatchBin].[Serial_Batch] AS [SerialBatch],
+ [WMS_ProdWHBatchBin].[GradeID], [WMS_ProdWHBatchBin].[UseByDate], [WMS_ProdWHBatchBin].[MfgDate], [WMS_ProdWHBatchBin].[StockNotesID],
+ CASE WHEN 1 = 0 THEN 0 %JoinStockLevels% ELSE [WMS_ProdWHBatchBin].[SOHQty] - [WMS_ProdWHBatchBin].[ReservedQty] END AS [StockQty],
+ 0 AS [PickedQty], 0 AS [BinLocationID], '''' AS [BinLocationCode], '''' AS [BinLocationDesc], 0 AS [BinIsFull], 0 AS [QtyUsedNow], 0 AS [PackageID], 0 AS [PackageQty],
+ %IsSelected% AS [IsSelected], 0 AS [IsProcessed], 0 AS [UOMID] %BatchCardFields%
+ FROM [WMS_ProdWHBatchBin] INNER JOIN [Product] ON [Product].[ID] = [WMS_ProdWHBatchBin].[ProductID] %InnerJoins%
+ WHERE [WMS_ProdWHBatchBin].[WarehouseID] = %WarehouseID% AND [WMS_ProdWHBatchBin].[BinLocationID] = %BinLocationID%
+ AND [WMS_ProdWHBatchBin].[SOHQty] - [WMS_ProdWHBatchBin].[ReservedQty] > 0) AS [Stock] WHERE 1 = 1 %Generate_Where% ',
+ '[ProductCode], [SerialBatch]')
+INSERT INTO [SQL_Statements] ([Name], [SQL_Statement], [Order_By]) VALUES ('grdStockPutawayProduct',
+ 'SELECT [WMS_PutAwayLine].[ID], [WMS_PutAwayLine].[PutAwayID], [WMS_PutAwayLine].[PrincipalID], [WMS_PutAwayLine].[ProductID], [Product].[Code] AS [ProductCode],
+ [Product].[ShortDescription] AS [ProductDesc], [Product].[ProductGroupID], [WMS_PutAwayLine].[UOMID], [WMS_PutAwayLine].[StockQty], [WMS_PutAwayLine].[PickedQty], %IsSelected% AS [IsSelected]
+ FROM [WMS_PutAwayLine] LEFT JOIN [Product] ON [Product].[ID] = [WMS_PutAwayLine].[ProductID] WHERE [WMS_PutAwayLine].[PutAwayID] = %PutAwayID% ',
+ '[Product].[Code]')
+INSERT INTO [SQL_Statements] ([Name], [SQL_Statement], [Order_By]) VALUES ('grdStockPutawayBatchBin',
+ 'SELECT [WMS_PutAwayBatchBin].[ID], [WMS_PutAwayBatchBin].[PutAwayID], [WMS_PutAwayBatchBin].[PrincipalID], [WMS_PutAwayBatchBin].[ProductID], [Product].[Code] AS [ProductCode],
+ [Product].[ShortDescription] AS [ProductDesc], 0 AS [ProdWHBatchBinID], [WMS_PutAwayBatchBin].[SerialBatch], [WMS_PutAwayBatchBin].[GradeID], [WMS_PutAwayBatchBin].[UseByDate],
+ [WMS_PutAwayBatchBin].[MfgDate], [WMS_PutAwayBatchBin].[StockQty], [WMS_PutAwayBatchBin].[PickedQty], [WMS_PutAwayBatchBin].[BinLocationID], [WMS_BinLocation].[Code] AS [BinLocationCode],
+ [WMS_BinLocation].[Description] AS [BinLocationDesc], 0 AS [BinIsFull], 0 AS [QtyUsedNow], [WMS_PutAwayBatchBin].[UOMID], [WMS_PutAwayBatchBin].[PackageID], 0 AS [PackageQty],
+ [WMS_PutAwayBatchBin].[MixName], [WMS_PutAwayBatchBin].[IssueNo], [WMS_PutAwayBatchBin].[StockNotesID], 0 AS [IsProcessed]
+ FROM [WMS_PutAwayBatchBin] LEFT JOIN [Product] ON [Product].[ID] = [WMS_PutAwayBatchBin].[ProductID] LEFT JOIN [WMS_BinLocation] ON [WMS_BinLocation].[ID] = [WMS_PutAwayBatchBin].[BinLocationID]
+ WHERE [WMS_PutAwayBatchBin].[PutAwayID] = %PutAwayID% ',
+ '[Product].[Code], [WMS_BinLocation].[Code]')
+-- The lines of the packages (pallets) a put-away moves: %OtherPackageID% lists ", <PackageID>" each.
+INSERT INTO [SQL_Statements] ([Name], [SQL_Statement], [Order_By]) VALUES ('grdStockPutawayPalletLines',
+ 'SELECT [WMS_PackageLine].* FROM [WMS_PackageLine] WHERE [WMS_PackageLine].[PackageID] IN (0 %OtherPackageID%) ', '[WMS_PackageLine].[ID]')
+-- A stocktake's lines (clsStocktakeLine.GetStocktakeLines adds " AND ..." and the order).
+INSERT INTO [SQL_Statements] ([Name], [SQL_Statement], [Order_By]) VALUES ('grdStocktakeLines',
+ 'SELECT [StocktakeLine].*, [Product].[Code] AS [ProductCode], [Product].[ShortDescription] AS [ProductDesc], [WMS_BinLocation].[Code] AS [BinLocationCode]
+ FROM [StocktakeLine] LEFT JOIN [Product] ON [Product].[ID] = [StocktakeLine].[ProductID] LEFT JOIN [WMS_BinLocation] ON [WMS_BinLocation].[ID] = [StocktakeLine].[BinLocationID]
+ WHERE [StocktakeLine].[StocktakeID] = %StocktakeID% ',
+ '[StocktakeLine].[PageNo], [StocktakeLine].[LineNo]')
+-- A stock order's pre-planned bins, the quantity as QtyPreBooked (clsStockOrderPrePlanning).
+INSERT INTO [SQL_Statements] ([Name], [SQL_Statement], [Order_By]) VALUES ('grdStockOrderPrePlanningLines',
+ 'SELECT [StockOrderPrePlanning].[ID], [StockOrderPrePlanning].[StockOrderLineID], [StockOrderPrePlanning].[BinLocationID], [WMS_BinLocation].[Code] AS [BinLocationCode],
+ [StockOrderPrePlanning].[Qty] AS [QtyPreBooked] FROM [StockOrderPrePlanning] INNER JOIN [StockOrderLine] ON [StockOrderLine].[ID] = [StockOrderPrePlanning].[StockOrderLineID]
+ LEFT JOIN [WMS_BinLocation] ON [WMS_BinLocation].[ID] = [StockOrderPrePlanning].[BinLocationID] WHERE [StockOrderLine].[StockOrderID] = %StockOrderID% ORDER BY [StockOrderPrePlanning].[ID] ', '')
+-- A batch of a product in a warehouse (clsProductWarehouseBatch.GetDetails adds "WHERE ProdWHBatchID = ...").
+INSERT INTO [SQL_Statements] ([Name], [SQL_Statement], [Order_By]) VALUES ('dtlProductWarehouseBatch',
+ 'SELECT * FROM (SELECT [WMS_ProdWHBatch].[ID] AS [ProdWHBatchID], [WMS_ProdWHBatch].[PrincipalID], [WMS_ProdWHBatch].[WarehouseID], [WMS_ProdWHBatch].[ProductID],
+ [Product].[Code] AS [ProductCode], [Product].[LongDescription] AS [ProductDescription], [WMS_ProdWHBatch].[Serial_Batch], [WMS_ProdWHBatch].[GradeID],
+ [WMS_ProdWHBatch].[UseByDate], [WMS_ProdWHBatch].[MfgDate], [WMS_ProdWHBatch].[SOHQty], [WMS_ProdWHBatch].[CommittedQty]
+ FROM [WMS_ProdWHBatch] INNER JOIN [Product] ON [Product].[ID] = [WMS_ProdWHBatch].[ProductID]) AS [ProductWarehouseBatch] ', '')
+-- The products of the orders to pick (%CustomerOrderIDs%) that their warehouse has too little free
+-- stock of (clsCustomerOrderBulkSlip.FindInsufficientStock).
+INSERT INTO [SQL_Statements] ([Name], [SQL_Statement], [Order_By]) VALUES ('grdCustmerOrderPickPrompt',
+ 'SELECT [Ordered].[WarehouseID], [Ordered].[PrincipalID], [Ordered].[ProductID], [Product].[Code] AS [ProductCode], [Product].[ShortDescription] AS [ProductDesc],
+ [Ordered].[QtyOrdered], ISNULL([Stock].[FreeQty], 0) AS [QtyAvailable]
+ FROM (SELECT [CustomerOrder].[WarehouseID], [CustomerOrder].[PrincipalID], [CustomerOrderLine].[ProductID], SUM([CustomerOrderLine].[SOHQuantity]) AS [QtyOrdered]
+       FROM [CustomerOrderLine] INNER JOIN [CustomerOrder] ON [CustomerOrder].[ID] = [CustomerOrderLine].[CustomerOrderID]
+       WHERE [CustomerOrder].[ID] IN (%CustomerOrderIDs%) GROUP BY [CustomerOrder].[WarehouseID], [CustomerOrder].[PrincipalID], [CustomerOrderLine].[ProductID]) AS [Ordered]
+ INNER JOIN [Product] ON [Product].[ID] = [Ordered].[ProductID]
+ LEFT JOIN (SELECT [WarehouseID], [PrincipalID], [ProductID], SUM([SOHQty] - [CommittedQty]) AS [FreeQty] FROM [WMS_ProdWHBatch] GROUP BY [WarehouseID], [PrincipalID], [ProductID]) AS [Stock]
+ ON [Stock].[WarehouseID] = [Ordered].[WarehouseID] AND [Stock].[PrincipalID] = [Ordered].[PrincipalID] AND [Stock].[ProductID] = [Ordered].[ProductID]
+ WHERE [Ordered].[QtyOrdered] > ISNULL([Stock].[FreeQty], 0) ', '')
+-- The pick faces of products below their minimum (clsPickFaceReplenishment; it adds " WHERE 1 = 1 AND ..."):
+-- the stock in the pick bin (SOHQty), what orders hold committed (QtyOrdered, PickQty), and what
+-- brings the face to its minimum, or to its maximum with %ReplenishToMax% 1 (RequiredQty).
+INSERT INTO [SQL_Statements] ([Name], [SQL_Statement], [Order_By]) VALUES ('TaskActions_PickFaceReplenishListing',
+ 'SELECT * FROM (SELECT [Face].*, CASE WHEN %ReplenishToMax% = 1 THEN [Face].[MaxQuantity] ELSE [Face].[MinQuantity] END - [Face].[SOHQty] AS [RequiredQty]
+ FROM (SELECT [PF].[ID], [PWH].[PrincipalID], [PWH].[ProductID], [Product].[Code] AS [ProductCode], [PWH].[WarehouseID], [PF].[BinLocationID], [PF].[MinQuantity], [PF].[MaxQuantity],
+       ISNULL((SELECT SUM([Bin].[SOHQty]) FROM [WMS_ProdWHBatchBin] AS [Bin] WHERE [Bin].[PrincipalID] = [PWH].[PrincipalID] AND [Bin].[ProductID] = [PWH].[ProductID]
+               AND [Bin].[WarehouseID] = [PWH].[WarehouseID] AND [Bin].[BinLocationID] = [PF].[BinLocationID]), 0) AS [SOHQty],
+       [PWH].[CommittedQty] AS [QtyOrdered], [PWH].[CommittedQty] AS [PickQty]
+       FROM [WMS_ProdWHPickFace] AS [PF] INNER JOIN [WMS_ProdWH] AS [PWH] ON [PWH].[ID] = [PF].[ProductWarehouseID] INNER JOIN [Product] ON [Product].[ID] = [PWH].[ProductID]
+       WHERE [PF].[Active] = 1) AS [Face] WHERE [Face].[SOHQty] < [Face].[MinQuantity]) AS [Replenish] ', '')
 GO
 
 -- Finance: invoices, journals, GL
