@@ -244,7 +244,8 @@ Public Class ClientTests
 
     <Fact>
     Public Sub Messages_ShowTheirTexts_NotTheirKeys()
-        ' The fresh database has no TAX rows: the default tax class reports that its code is not set up.
+        ' Without its TAX rows (the seed's taken out) the default tax class reports that its code is not set up.
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("DELETE FROM [Param] WHERE [Param] IN ('TAX', 'BAS_DEFAULT_TAX')"))
         gchlHandler.GetMessageHistory()
         DBStructure.clsTax.GetDefaultTaxClass(gtypConnection)
         Dim sShown As String = gchlHandler.GetMessageHistory()

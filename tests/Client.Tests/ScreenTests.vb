@@ -109,7 +109,6 @@ Public Class ScreenTests
     <Fact>
     Public Sub Grids_ShowTheRowsTheirScreensLoad_AndTakeANewLine()
         Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [PriceLevel] ([Code], [Description], [DiscountLevel], [DefaultDiscount], [MarkUpPercent]) VALUES ('RETAIL', 'Retail', 1, 0, 0), ('TRADE', 'Trade', 2, 10, 5)"))
-        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID]) VALUES ('CONTRACT', 'Contract price', 1, 1), ('LEVEL', 'Price level', 2, 2)"))
         Dim frmLevels As DBStructure.frmPriceLevel = Open(Of DBStructure.frmPriceLevel)("mnupricelevel")
         Assert.Equal({"RETAIL|Retail|1|0.00|0.00", "TRADE|Trade|2|10.00|5.00", "||||"}, Shown(frmLevels, "grdPriceLevel"))
         Type(frmLevels, "grdPriceLevel", 2, "Description", "Wholesale")
@@ -118,7 +117,7 @@ Public Class ScreenTests
         Type(frmLevels, "grdPriceLevel", 2, "Markup Percent", "5")
         Type(frmLevels, "grdPriceLevel", 2, "Default Discount", "4")
         Assert.Equal({"WHOLE|Wholesale|3|4.00|5.00", "||||"}, Shown(frmLevels, "grdPriceLevel").Skip(2))
-        Assert.Equal({"CONTRACT|Contract price|1", "LEVEL|Price level|2"}, Shown(Open(Of DBStructure.frmPricingMethodPriority)("mnupricingmethodpriority_edit"), "grdPricingMethodPriority"))
+        Assert.Equal({"LIST_PRICE|List price|1", "PRICE_LEVEL|Product price level|2"}, Shown(Open(Of DBStructure.frmPricingMethodPriority)("mnupricingmethodpriority_edit"), "grdPricingMethodPriority").Take(2))
         Assert.Equal({"0||0", "1||0", "2||0"}, Shown(Open(Of DBStructure.frmRounding)("mnurounding"), "grdRounding").Take(3))
     End Sub
 
