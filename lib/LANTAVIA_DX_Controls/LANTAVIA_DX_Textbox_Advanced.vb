@@ -251,7 +251,8 @@ Public Class LANTAVIA_DX_Textbox_Advanced
 
     Protected Overrides Sub OnValidated(ByVal e As EventArgs)
         MyBase.OnValidated(e)
-        If Not SuppressLookup AndAlso Not IsSelectOnly() AndAlso If(Me.Text, "") <> _sLookedUpText Then LookupCode(False)
+        ' A select-only box that a screen has opened for typing (its Properties.ReadOnly cleared) looks its text up too.
+        If Not SuppressLookup AndAlso Not Me.Properties.ReadOnly AndAlso If(Me.Text, "") <> _sLookedUpText Then LookupCode(False)
     End Sub
 
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)

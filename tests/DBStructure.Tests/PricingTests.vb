@@ -106,6 +106,12 @@ Public Class PricingTests
         Return CType(Ctl(Of LANTAVIAGrid.XtraDBGrid)(frmForm, sGrid).DataSource, DataView)
     End Function
 
+    ''' <summary>Types sText into the box and leaves it, as a user does: its Validated looks the text up.</summary>
+    Private Shared Sub TypeInto(ByVal txtBox As LANTAVIA_DX_Controls.LANTAVIA_DX_Textbox_Advanced, ByVal sText As String)
+        txtBox.Text = sText
+        txtBox.GetType.GetMethod("OnValidated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(txtBox, {EventArgs.Empty})
+    End Sub
+
     Private Shared Function IDOf(ByVal sTable As String, ByVal sCodeColumn As String, ByVal sCode As String) As Long
         Return CLng(gtypConnection.dbcConnector.GetDataSet("SELECT [ID] FROM [" & sTable & "] WHERE [" & sCodeColumn & "] = @Code", "Table", New Hashtable From {{"@Code", sCode}}).Tables(0).Rows(0)(0))
     End Function
@@ -209,8 +215,9 @@ Public Class PricingTests
         Assert.False(Box(frmPromotion, "txtCode").Properties.ReadOnly)
         Box(frmPromotion, "txtCode").Text = "SUMMER"
         Ctl(Of Control)(frmPromotion, "txtDescription").Text = "Summer discount"
-        Box(frmPromotion, "txtCustomer").PopulateDetails(IDOf("Debtor", "DebtorNo", "CUST1"))
-        Box(frmPromotion, "txtProduct").PopulateDetails(IDOf("Product", "Code", "PROD1"))
+        ' Codes typed into the boxes the customer and product choices open are looked up as the user leaves them.
+        TypeInto(Box(frmPromotion, "txtCustomer"), "CUST1")
+        TypeInto(Box(frmPromotion, "txtProduct"), "PROD1")
         Ctl(Of Control)(frmPromotion, "txtDiscount").Text = "5"
         Assert.Contains("The record has been saved.", Click(frmPromotion, "btnSave"))
 
