@@ -13106,3 +13106,38 @@ WHERE [BulkPickSlipID] = @BulkPickSlipID AND [OperationalStatusID] NOT IN (SELEC
 UPDATE [SalesOrderBulkSlip] SET [StatusID] = ISNULL((SELECT [ID] FROM [Param] WHERE [Param] = 'SALES_ORDER_PHYSICAL_STATUS' AND [NumField1] = 5), [StatusID]), [LastUpdated] = GETDATE()
 WHERE [ID] = @BulkPickSlipID
 GO
+
+-- ---------------------------------------------------------------- A manifest emptied (clsTMS_Manifest.RemoveAllConsignmentFromManifest)
+-- Every line taken off the manifest as clsTMS_Manifest.GetSQL_RemoveAnyStatusTrackingFromManifest
+-- takes one off: the planning records its lines lead to, and the next legs planned from them, go;
+-- each line's previous planning record opens again (not out, proposed or actual) with the status
+-- the line's manifest type and status give (TRACKING_STATUS and TRACKING_LOCATION by their enum
+-- values); the lines and their transport package links go, and the manifest shows the change.
+CREATE PROCEDURE [dbo].[RemoveTrackingFromManifest] @ManifestID bigint
+AS
+DECLARE @PickupLocationID bigint
+DECLARE @PickupStatusID bigint
+DECLARE @ReadyStatusID bigint
+DECLARE @ActiveStatusID bigint
+SET @PickupLocationID = (SELECT [ID] FROM [Param] WHERE [Param] = 'TRACKING_LOCATION' AND [NumField1] = 1)
+SET @PickupStatusID = (SELECT [ID] FROM [Param] WHERE [Param] = 'TRACKING_STATUS' AND [NumField1] = 1)
+SET @ReadyStatusID = (SELECT [ID] FROM [Param] WHERE [Param] = 'TRACKING_STATUS' AND [NumField1] = 3)
+SET @ActiveStatusID = (SELECT [ID] FROM [Param] WHERE [Param] = 'TRACKING_STATUS' AND [NumField1] = 5)
+DELETE FROM [TMS_ConsignmentPlanning] WHERE [ID] IN (SELECT [NextPlanningID] FROM [TMS_ManifestLine] WHERE [ManifestID] = @ManifestID AND [NextPlanningID] > 0)
+DELETE FROM [TMS_ManifestLine] WHERE [PrevPlanningID] IN (SELECT [NextPlanningID] FROM [TMS_ManifestLine] WHERE [ManifestID] = @ManifestID AND [NextPlanningID] > 0)
+UPDATE [PRV] SET [OutActualFlag] = 0, [OutProposedFlag] = 0, [LastMovementDate] = GETDATE(),
+    [StatusID] = CASE WHEN [PRV].[LocationReferenceTypeID] = @PickupLocationID THEN @PickupStatusID
+                      WHEN [PRV].[StatusID] IN (SELECT [ID] FROM [Param] WHERE [Param] = 'TRACKING_STATUS' AND [NumField1] = 90) THEN [PRV].[StatusID]
+                      WHEN [MTRK].[ManifestType] IN (11, 12) THEN @ReadyStatusID
+                      WHEN [MTRK].[ManifestType] IN (14, 15, 16, 17) THEN ISNULL((SELECT [ID] FROM [Param] WHERE [Param] = 'TRACKING_STATUS'
+                          AND [NumField1] = CASE [MTRK].[ManifestType] WHEN 17 THEN 91 WHEN 14 THEN 92 WHEN 15 THEN 93 ELSE 94 END), [PRV].[StatusID])
+                      WHEN [MTRK].[LineStatusID] = @ActiveStatusID THEN @ReadyStatusID
+                      WHEN [MTRK].[ManifestType] = 10 THEN @ReadyStatusID
+                      ELSE [PRV].[StatusID] END,
+    [RemovedFromActiveManifestFlag] = CASE WHEN [MTRK].[LineStatusID] = @ActiveStatusID THEN 1 ELSE [PRV].[RemovedFromActiveManifestFlag] END
+FROM [TMS_ConsignmentPlanning] AS [PRV] INNER JOIN [TMS_ManifestLine] AS [MTRK] ON [PRV].[ID] = [MTRK].[PrevPlanningID]
+WHERE [MTRK].[ManifestID] = @ManifestID
+DELETE FROM [TMS_TransportPackageManifestLine] WHERE [ManifestLineID] IN (SELECT [ID] FROM [TMS_ManifestLine] WHERE [ManifestID] = @ManifestID)
+DELETE FROM [TMS_ManifestLine] WHERE [ManifestID] = @ManifestID
+UPDATE [TMS_Manifest] SET [LastUpdated] = GETDATE() WHERE [ID] = @ManifestID
+GO

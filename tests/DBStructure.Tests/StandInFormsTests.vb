@@ -434,6 +434,25 @@ Public Class StandInFormsTests
     End Sub
 
     <Fact>
+    Public Sub ManifestEmptied_ReopensEachLinesPreviousLeg_AndDropsTheLegsPlannedAfterIt()
+        Dim lStatus As Func(Of Integer, Long) = Function(iStatus) DBStructure.clsParamVar.GetID(gtypConnection, "TRACKING_STATUS", iStatus, ReturnTypes.NumField1, False)
+        Dim lDepot As Long = DBStructure.clsParamVar.GetID(gtypConnection, "TRACKING_LOCATION", e_LocationReferenceType.Warehouse_Depot, ReturnTypes.NumField1, False)
+        ' A delivery line from the depot leg (out on the manifest) to the receiver's leg, and the leg planned after that.
+        Dim lManifestID As Long = Insert("INSERT INTO [TMS_Manifest] ([StatusID]) VALUES (0)", Nothing)
+        Dim sPlanning As String = "INSERT INTO [TMS_ConsignmentPlanning] ([LocationReferenceTypeID], [StatusID], [OutProposedFlag], [OutActualFlag]) VALUES (@Location, @Status, 1, 1)"
+        Dim lDepotLeg As Long = Insert(sPlanning, New Hashtable From {{"@Location", lDepot}, {"@Status", lStatus(e_TrackingStatus.Active)}})
+        Dim lReceiverLeg As Long = Insert(sPlanning, New Hashtable From {{"@Location", lDepot}, {"@Status", lStatus(e_TrackingStatus.Proposed)}})
+        Dim sLine As String = "INSERT INTO [TMS_ManifestLine] ([ManifestID], [ManifestType], [LineStatusID], [PrevPlanningID], [NextPlanningID]) VALUES (@Manifest, @Type, @Status, @Prev, @Next)"
+        Insert(sLine, New Hashtable From {{"@Manifest", lManifestID}, {"@Type", CInt(e_TrackingLocation.Delivery)}, {"@Status", lStatus(e_TrackingStatus.Proposed)}, {"@Prev", lDepotLeg}, {"@Next", lReceiverLeg}})
+        Insert(sLine, New Hashtable From {{"@Manifest", 0}, {"@Type", CInt(e_TrackingLocation.Delivery)}, {"@Status", lStatus(e_TrackingStatus.Proposed)}, {"@Prev", lReceiverLeg}, {"@Next", 0}})
+
+        Assert.True(DBStructure.clsTMS_Manifest.RemoveAllConsignmentFromManifest(lManifestID, gtypConnection, False, False), gchlHandler.GetMessageHistory())
+        Assert.Equal(0, gtypConnection.dbcConnector.GetDataSet("SELECT [ID] FROM [TMS_ManifestLine]").Tables(0).Rows.Count)
+        Dim dtLegs As DataTable = gtypConnection.dbcConnector.GetDataSet("SELECT [ID], [StatusID], [OutProposedFlag], [OutActualFlag] FROM [TMS_ConsignmentPlanning]").Tables(0)
+        Assert.Equal({lDepotLeg & " " & lStatus(e_TrackingStatus.Ready) & " 0 0"}, dtLegs.Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray)))
+    End Sub
+
+    <Fact>
     Public Sub NewJob_TakesItsNumberOnAConnectionOfItsOwn_WhileTheJobsTransactionIsOpen()
         Insert("INSERT INTO [Param] ([Param], [Code], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES ('AUTO_NUMBER', 'COMMON_NUMBER', 4, 1, 'MFG_Job', 'JobNumber', 'J')", Nothing)
         Dim swWatch As Stopwatch = Stopwatch.StartNew()
