@@ -13141,3 +13141,52 @@ DELETE FROM [TMS_TransportPackageManifestLine] WHERE [ManifestLineID] IN (SELECT
 DELETE FROM [TMS_ManifestLine] WHERE [ManifestID] = @ManifestID
 UPDATE [TMS_Manifest] SET [LastUpdated] = GETDATE() WHERE [ID] = @ManifestID
 GO
+
+-- ---------------------------------------------------------------- A customer order despatched once its labels are verified (the server's queue, clsServerQueue.ProcessLabelVerification)
+-- As the queue's despatch of a picked order (clsCustomerOrder.DespatchOrder): each batch line's
+-- shipped stock taken out of where it stands (the order's dispatch bin once picked there, else the
+-- batch line's own row) in the bin, batch and warehouse, with a despatch transaction
+-- (StockTransType.STOCKDESPATCH, 2); the order Despatched (CUSTOMER_ORDER_PHYSICAL_STATUS 6), or
+-- In transit (9) when it needs delivery, by the user. The last two arguments (the queue passes 1
+-- and 0) are not used: no caller says what they change.
+CREATE PROCEDURE [dbo].[DespatchCustOrder] @CustomerOrderID bigint, @UserID bigint, @Option1 int = 0, @Option2 int = 0
+AS
+DECLARE @DispatchBinID bigint
+SELECT @DispatchBinID = CASE WHEN ISNULL([WasPicked], 0) = 1 THEN ISNULL([DispatchBinID], 0) ELSE 0 END FROM [CustomerOrder] WHERE [ID] = @CustomerOrderID
+DECLARE @Lines TABLE ([BatchBinID] bigint, [SOHQty] decimal(18,6), [Qty] decimal(18,6), [LineID] bigint, [PackageID] bigint)
+INSERT INTO @Lines ([BatchBinID], [SOHQty], [Qty], [LineID], [PackageID])
+SELECT CASE WHEN @DispatchBinID > 0 THEN ISNULL((SELECT MIN([Dsp].[ID]) FROM [WMS_ProdWHBatchBin] AS [Dsp] WHERE [Dsp].[BinLocationID] = @DispatchBinID
+            AND [Dsp].[PrincipalID] = [Bin].[PrincipalID] AND [Dsp].[WarehouseID] = [Bin].[WarehouseID] AND [Dsp].[ProductID] = [Bin].[ProductID]
+            AND [Dsp].[Serial_Batch] = [Bin].[Serial_Batch] AND [Dsp].[GradeID] = [Bin].[GradeID] AND [Dsp].[StockNotesID] = [Bin].[StockNotesID]
+            AND ([Dsp].[UseByDate] = [Bin].[UseByDate] OR ([Dsp].[UseByDate] IS NULL AND [Bin].[UseByDate] IS NULL))
+            AND ([Dsp].[MfgDate] = [Bin].[MfgDate] OR ([Dsp].[MfgDate] IS NULL AND [Bin].[MfgDate] IS NULL))), [Bin].[ID]) ELSE [Bin].[ID] END,
+       [D].[SOHQtyShipped], [D].[QtyShipped], [D].[CustomerOrderLineID], [D].[PackageID]
+FROM [CustomerOrderBatchDetail] AS [D] INNER JOIN [WMS_ProdWHBatchBin] AS [Bin] ON [Bin].[ID] = [D].[ProdWHBatchBinID]
+WHERE [D].[CustomerOrderID] = @CustomerOrderID AND [D].[SOHQtyShipped] <> 0
+INSERT INTO [WMS_StockTransaction] ([PrincipalID], [ProductID], [WarehouseID], [BinLocationID], [Serial_Batch], [GradeID], [Qty], [TransactionQty], [TransactionDate], [TransactionType],
+    [DocumentDate], [ReferenceID], [ReferenceDetailLineID], [Reference], [UserID], [UOMID], [UseByDate], [MfgDate], [StockNotesID], [PackageID])
+SELECT [Bin].[PrincipalID], [Bin].[ProductID], [Bin].[WarehouseID], [Bin].[BinLocationID], [Bin].[Serial_Batch], [Bin].[GradeID], -[L].[SOHQty], -[L].[Qty], GETDATE(), 2,
+    GETDATE(), @CustomerOrderID, [L].[LineID], [CO].[OrderNo], @UserID, [COL].[ProductUOMID], [Bin].[UseByDate], [Bin].[MfgDate], [Bin].[StockNotesID], [L].[PackageID]
+FROM @Lines AS [L] INNER JOIN [WMS_ProdWHBatchBin] AS [Bin] ON [Bin].[ID] = [L].[BatchBinID]
+INNER JOIN [CustomerOrderLine] AS [COL] ON [COL].[ID] = [L].[LineID] INNER JOIN [CustomerOrder] AS [CO] ON [CO].[ID] = @CustomerOrderID
+UPDATE [WMS_ProdWHBatchBin] SET [SOHQty] = [SOHQty] - (SELECT SUM([SOHQty]) FROM @Lines AS [L] WHERE [L].[BatchBinID] = [WMS_ProdWHBatchBin].[ID]), [LastMovement] = GETDATE()
+WHERE [ID] IN (SELECT [BatchBinID] FROM @Lines)
+UPDATE [WMS_ProdWHBatch] SET [SOHQty] = [SOHQty] - (SELECT SUM([L].[SOHQty]) FROM @Lines AS [L] INNER JOIN [WMS_ProdWHBatchBin] AS [Bin] ON [Bin].[ID] = [L].[BatchBinID]
+        WHERE [Bin].[PrincipalID] = [WMS_ProdWHBatch].[PrincipalID] AND [Bin].[WarehouseID] = [WMS_ProdWHBatch].[WarehouseID] AND [Bin].[ProductID] = [WMS_ProdWHBatch].[ProductID]
+          AND [Bin].[Serial_Batch] = [WMS_ProdWHBatch].[Serial_Batch] AND [Bin].[GradeID] = [WMS_ProdWHBatch].[GradeID]
+          AND ([Bin].[UseByDate] = [WMS_ProdWHBatch].[UseByDate] OR ([Bin].[UseByDate] IS NULL AND [WMS_ProdWHBatch].[UseByDate] IS NULL))
+          AND ([Bin].[MfgDate] = [WMS_ProdWHBatch].[MfgDate] OR ([Bin].[MfgDate] IS NULL AND [WMS_ProdWHBatch].[MfgDate] IS NULL)))
+WHERE EXISTS (SELECT 1 FROM @Lines AS [L] INNER JOIN [WMS_ProdWHBatchBin] AS [Bin] ON [Bin].[ID] = [L].[BatchBinID]
+        WHERE [Bin].[PrincipalID] = [WMS_ProdWHBatch].[PrincipalID] AND [Bin].[WarehouseID] = [WMS_ProdWHBatch].[WarehouseID] AND [Bin].[ProductID] = [WMS_ProdWHBatch].[ProductID]
+          AND [Bin].[Serial_Batch] = [WMS_ProdWHBatch].[Serial_Batch] AND [Bin].[GradeID] = [WMS_ProdWHBatch].[GradeID]
+          AND ([Bin].[UseByDate] = [WMS_ProdWHBatch].[UseByDate] OR ([Bin].[UseByDate] IS NULL AND [WMS_ProdWHBatch].[UseByDate] IS NULL))
+          AND ([Bin].[MfgDate] = [WMS_ProdWHBatch].[MfgDate] OR ([Bin].[MfgDate] IS NULL AND [WMS_ProdWHBatch].[MfgDate] IS NULL)))
+UPDATE [WMS_ProdWH] SET [SOHQty] = [SOHQty] - (SELECT SUM([L].[SOHQty]) FROM @Lines AS [L] INNER JOIN [WMS_ProdWHBatchBin] AS [Bin] ON [Bin].[ID] = [L].[BatchBinID]
+        WHERE [Bin].[PrincipalID] = [WMS_ProdWH].[PrincipalID] AND [Bin].[WarehouseID] = [WMS_ProdWH].[WarehouseID] AND [Bin].[ProductID] = [WMS_ProdWH].[ProductID])
+WHERE EXISTS (SELECT 1 FROM @Lines AS [L] INNER JOIN [WMS_ProdWHBatchBin] AS [Bin] ON [Bin].[ID] = [L].[BatchBinID]
+        WHERE [Bin].[PrincipalID] = [WMS_ProdWH].[PrincipalID] AND [Bin].[WarehouseID] = [WMS_ProdWH].[WarehouseID] AND [Bin].[ProductID] = [WMS_ProdWH].[ProductID])
+UPDATE [CustomerOrder] SET [OperationalStatusID] = ISNULL((SELECT [ID] FROM [Param] WHERE [Param] = 'CUSTOMER_ORDER_PHYSICAL_STATUS'
+        AND [NumField1] = CASE WHEN [CustomerOrder].[DeliveryRequired] = 1 THEN 9 ELSE 6 END), [OperationalStatusID]),
+    [DespatchDate] = GETDATE(), [LastUserID] = @UserID, [LastUpdated] = GETDATE()
+WHERE [ID] = @CustomerOrderID
+GO

@@ -453,6 +453,55 @@ Public Class StandInFormsTests
     End Sub
 
     <Fact>
+    Public Sub LabelsVerifiedForAManifest_DespatchItsPickedOrder_WhenTheClientSaysSo()
+        Assert.True(gsecSecurity.Login("admin", "admin", False))
+        ' Ten in bin A-01; an order of four picked from them, on a consignment on a manifest.
+        Dim lPrincipalID As Long = Insert("INSERT INTO [WMS_Principal] ([CustomerID]) VALUES (0)", Nothing)
+        Dim lWarehouseID As Long = Insert("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES ('WH1', 'WH1')", Nothing)
+        Dim lBinID As Long = Insert("INSERT INTO [WMS_BinLocation] ([Code], [Description], [WarehouseID]) VALUES ('A-01', 'A-01', @WarehouseID)", New Hashtable From {{"@WarehouseID", lWarehouseID}})
+        Dim lProductID As Long = Insert("INSERT INTO [Product] ([Code], [ShortDescription], [LongDescription]) VALUES ('BOLT', 'BOLT', 'BOLT')", Nothing)
+        Assert.True(DBStructure.clsProductWarehouse.InsertWMS_ProdWH(gtypConnection, New cls_WMS_ProdWH With {.ProductID = lProductID, .WarehouseID = lWarehouseID, .PrincipalID = lPrincipalID, .Active = YesNoType.Yes}))
+        Assert.True(DBStructure.clsStockAdjustment.SaveStockAdjustment({New cls_WMS_StockTransaction With {
+            .PrincipalID = lPrincipalID, .WarehouseID = lWarehouseID, .ProductID = lProductID, .BinLocationID = lBinID, .Qty = 10, .TransactionQty = 10,
+            .TransactionType = StockTransType.STOCKADJUST, .TransactionDate = Now, .DocumentDate = Today, .UserID = gchlHandler.UserID, .Reference = "Count"}}, gtypConnection))
+        Dim typOrder As New cls_CustomerOrder With {.OrderNo = "CO1", .PrincipalID = lPrincipalID, .WarehouseID = lWarehouseID, .OrderDate = Today, .DeliveryDate = Today,
+            .DateEntered = Now, .LastUpdated = Now, .WasPicked = YesNoType.Yes, .DeliveryRequired = YesNoType.No,
+            .OperationalStatusID = DBStructure.clsCustomerOrderPhysicalStatusVariables.GetStatusID(eCustOrdPhysicalStatus.Picked, gtypConnection)}
+        typOrder.CustomerOrderLines.Add(New cls_CustomerOrderLine With {.LineNumber = "1", .ProductID = lProductID, .QtyOrdered = 4, .SOHQuantity = 4, .QtyShipped = 4})
+        With gtypConnection.dbcConnector
+            Assert.True(.BeginTransaction())
+            Assert.True(.ExecTransaction(DBStructure.clsCustomerOrder.GetSQL_Insert_CustomerOrder(typOrder, gtypConnection)))
+            typOrder.ID = .Identity
+            Assert.True(DBStructure.clsCustomerOrder.UpdateCustomerOrder(typOrder, False, False, gtypConnection, Nothing, True))
+            Assert.True(DBStructure.clsCustomerOrderBatchDetail.SaveCustomerOrderBatchDetais(New List(Of cls_CustomerOrderBatchDetail) From {New cls_CustomerOrderBatchDetail With {
+                .CustomerOrderID = typOrder.ID, .CustomerOrderLineID = typOrder.CustomerOrderLines(0).ID, .ProductID = lProductID, .QtyShipped = 4, .SOHQtyShipped = 4, .PickedFlag = YesNoType.Yes,
+                .ProdWHBatchBinID = CLng(gtypConnection.dbcConnector.GetDataSet("SELECT [ID] FROM [WMS_ProdWHBatchBin]").Tables(0).Rows(0)(0))}}, gtypConnection))
+            Assert.True(.CommitTransaction())
+        End With
+        Dim htValues As New Hashtable From {{"@OrderID", typOrder.ID}, {"@LineID", typOrder.CustomerOrderLines(0).ID}, {"@UserID", gchlHandler.UserID},
+                                            {"@Yes", DBStructure.clsParamVar.GetID(gtypConnection, "YESNO", YesNoType.Yes)}, {"@Type", CInt(eServerQueueReferenceType.LabelVerification)}}
+        htValues("@ConsignmentID") = Insert("INSERT INTO [TMS_Consignment] ([CustomerOrderID]) VALUES (@OrderID)", htValues)
+        htValues("@CNLineID") = Insert("INSERT INTO [TMS_ConsignmentLine] ([ConsignmentID]) VALUES (@ConsignmentID)", htValues)
+        htValues("@ItemID") = Insert("INSERT INTO [TMS_CNItemLine] ([ConsignmentLineID], [CustomerOrderLineID]) VALUES (@CNLineID, @LineID)", htValues)
+        htValues("@ManifestID") = Insert("INSERT INTO [TMS_Manifest] ([StatusID]) VALUES (0)", htValues)
+        Insert("INSERT INTO [TMS_ManifestLine] ([ManifestID], [CNItemLineID], [ConsignmentID], [OrderPosition]) VALUES (@ManifestID, @ItemID, @ConsignmentID, 1)", htValues)
+
+        ' The client despatches orders once their labels are verified; the handheld verified the manifest's.
+        Insert("INSERT INTO [ClientPreferences] ([FieldName], [DefaultID]) VALUES ('DESPATCH_ORDERS_VERIFICATION', @Yes)", htValues)
+        DBStructure.clsClientPreferences.ResetPref(gtypConnection, "DESPATCH_ORDERS_VERIFICATION")
+        htValues("@VerificationID") = Insert("INSERT INTO [ServerLabelVerification] ([ManifestID], [BulkSlipID], [ShortLabelVerifyFlag]) VALUES (@ManifestID, 0, 0)", htValues)
+        Insert("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [UserID]) VALUES (@Type, @VerificationID, 0, GETDATE(), @UserID)", htValues)
+        DBStructure.clsServerQueue.ProcessQueue(gtypConnection, Nothing, True)
+
+        Dim fnRows As Func(Of String, String()) = Function(sSQL) gtypConnection.dbcConnector.GetDataSet(sSQL).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(o) If(TypeOf o Is String, o, CDec(o))))).ToArray
+        Assert.Equal(New String() {}, fnRows("SELECT [LastError] FROM [ServerQueue]"))
+        Assert.Equal({"6"}, fnRows("SELECT [SOHQty] FROM [WMS_ProdWHBatchBin] UNION SELECT [SOHQty] FROM [WMS_ProdWHBatch] UNION SELECT [SOHQty] FROM [WMS_ProdWH]"))
+        Assert.Equal({"-4"}, fnRows("SELECT [Qty] FROM [WMS_StockTransaction] WHERE [TransactionType] = " & CInt(StockTransType.STOCKDESPATCH)))
+        Assert.Equal({DBStructure.clsCustomerOrderPhysicalStatusVariables.GetStatusID(eCustOrdPhysicalStatus.Despatched, gtypConnection) & " 1"},
+                     fnRows("SELECT [CustomerOrder].[OperationalStatusID], [TMS_Manifest].[LabelsVerifiedFlag] FROM [CustomerOrder], [TMS_Manifest]"))
+    End Sub
+
+    <Fact>
     Public Sub NewJob_TakesItsNumberOnAConnectionOfItsOwn_WhileTheJobsTransactionIsOpen()
         Insert("INSERT INTO [Param] ([Param], [Code], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES ('AUTO_NUMBER', 'COMMON_NUMBER', 4, 1, 'MFG_Job', 'JobNumber', 'J')", Nothing)
         Dim swWatch As Stopwatch = Stopwatch.StartNew()
