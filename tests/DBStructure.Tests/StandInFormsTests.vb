@@ -271,10 +271,12 @@ Public Class StandInFormsTests
 
     <Fact>
     Public Sub SMSSentForAManifestLine_MarksThatLineSent()
-        Dim sParam As String = "INSERT INTO [Param] ([Param], [Code], [NumField1]) VALUES (@Param, @Code, @Value)"
-        Dim lManifestType As Long = Insert(sParam, New Hashtable From {{"@Param", "EXPORT_MAILING_TYPE"}, {"@Code", "MANIFEST"}, {"@Value", CInt(EnumEmailAndExportType.Manifest)}})
+        ' The list of SMS statuses, where the seed has none.
+        Dim sParam As String = "INSERT INTO [Param] ([Param], [Code], [NumField1]) SELECT @Param, @Code, @Value WHERE NOT EXISTS (SELECT 1 FROM [Param] WHERE [Param] = @Param AND [NumField1] = @Value)"
+        Dim lManifestType As Long = Insert("INSERT INTO [Param] ([Param], [Code], [NumField1]) VALUES ('EXPORT_MAILING_TYPE', 'SMS_MANIFEST', @Value)", New Hashtable From {{"@Value", CInt(EnumEmailAndExportType.Manifest)}})
         Insert(sParam, New Hashtable From {{"@Param", "MANIFEST_SMS_STATUS"}, {"@Code", "FAILED"}, {"@Value", 0}})
-        Dim lSentID As Long = Insert(sParam, New Hashtable From {{"@Param", "MANIFEST_SMS_STATUS"}, {"@Code", "SENT"}, {"@Value", 1}})
+        Insert(sParam, New Hashtable From {{"@Param", "MANIFEST_SMS_STATUS"}, {"@Code", "SENT"}, {"@Value", 1}})
+        Dim lSentID As Long = DBStructure.clsParamVar.GetID(gtypConnection, "MANIFEST_SMS_STATUS", 1)
         Dim lManifestID As Long = Insert("INSERT INTO [TMS_Manifest] ([StatusID]) VALUES (0)", Nothing)
         Dim lLineIDs As Long() = {1, 2}.Select(Function(i) Insert("INSERT INTO [TMS_ManifestLine] ([ManifestID]) VALUES (@ManifestID)", New Hashtable From {{"@ManifestID", lManifestID}})).ToArray
         Dim lLogID As Long = Insert("INSERT INTO [SMSLog] ([DocumentTypeID], [DocumentID], [DocumentID_2]) VALUES (@Type, @ManifestID, @LineID)",
