@@ -35,7 +35,9 @@ Friend Module StandInFunctions
         Protected MustOverride Function Compute(args() As Object) As Object
     End Class
 
+    ''' <summary>A date argument; a number is that many days from 1900-01-01, as SQL Server reads a number as a datetime (DATEDIFF(dd, 0, d)).</summary>
     Private Function ArgDate(ByVal oValue As Object, ByRef dtValue As DateTime) As Boolean
+        If TypeOf oValue Is Long OrElse TypeOf oValue Is Double Then dtValue = New DateTime(1900, 1, 1).AddDays(Convert.ToDouble(oValue)) : Return True
         Return SqlRewrites.ToDate(oValue, dtValue)
     End Function
 

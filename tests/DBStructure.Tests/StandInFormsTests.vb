@@ -504,6 +504,12 @@ Public Class StandInFormsTests
     End Sub
 
     <Fact>
+    Public Sub UnavailableDay_IsFoundByItsDateWhateverItsTime()
+        Insert("INSERT INTO [UnavailableDates] ([DateDayUnavail], [WarehouseID], [TypeID], [Active]) VALUES (@When, 0, 1, 1)", New Hashtable From {{"@When", New Date(2026, 3, 10, 14, 30, 0)}})
+        Assert.Equal({1, 0}, {New Date(2026, 3, 10), New Date(2026, 3, 11)}.Select(Function(dteDay) DBStructure.clsUnavailableDates.Get_UnavailableDateCount(dteDay, e_UnavailableDateType.AllDefinedUnavailableDates, 0, 0, 0, 0, gtypConnection)))
+    End Sub
+
+    <Fact>
     Public Sub NewJob_TakesItsNumberOnAConnectionOfItsOwn_WhileTheJobsTransactionIsOpen()
         Insert("INSERT INTO [Param] ([Param], [Code], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES ('AUTO_NUMBER', 'COMMON_NUMBER', 4, 1, 'MFG_Job', 'JobNumber', 'J')", Nothing)
         Dim swWatch As Stopwatch = Stopwatch.StartNew()
