@@ -4,7 +4,7 @@
 ' forms), splitting of batches without semicolons, and the rewrites of one statement (TOP,
 ' alias = expression in a select list, ISNULL, STRING_AGG, a number written before a word,
 ' FOR XML PATH(''), VALUES with column names, @@IDENTITY/SCOPE_IDENTITY, @@ROWCOUNT, the catalog (sys.objects, sys.columns, OBJECT_ID), DATEADD/DATEDIFF/DATEPART parts, YEAR/MONTH/DAY, Now(), RIGHT, CONVERT/CAST
-' (to dates, DECIMAL(p, s) to text), + beside text, DELETE without FROM, UPDATE/DELETE
+' (to dates, times and DATETIMEOFFSET, DECIMAL(p, s) to text, CONVERT's styles), + beside text, DELETE without FROM, UPDATE/DELETE
 ' .. FROM .. JOIN, (SELECT) UNION (SELECT), CREATE TABLE identity keys, (MAX) and case-insensitive
 ' text; bit and datetime stay, as Mono.Data.Sqlite reads them as Boolean and DateTime). The
 ' functions SQLite lacks (GETDATE, DATEADD, LIKE with [..] classes, ...) are in StandInFunctions;
@@ -506,7 +506,9 @@ Friend Module SqlRewrites
         End If
         sText = Regex.Replace(sText, "\(\s*MAX\s*\)", "", RX_OPT)
         ' CONVERT(type, value[, style]) becomes CAST(value AS type); CAST to dates goes to the stand-in's functions.
-        sText = RewriteCalls(sText, "CONVERT", Function(lstArgs) If(lstArgs.Count < 2, Nothing, "CAST(" & lstArgs(1) & " AS " & lstArgs(0) & ")"))
+        ' CONVERT(text type, value, style) of a date or number writes it in the style's form.
+        sText = RewriteCalls(sText, "CONVERT", Function(lstArgs) If(lstArgs.Count < 2, Nothing,
+            If(lstArgs.Count = 3 AndAlso Regex.IsMatch(lstArgs(0), "^\s*N?(VAR)?CHAR\b", RX_OPT), "T_STYLE(" & lstArgs(1) & ", " & lstArgs(2) & ")", "CAST(" & lstArgs(1) & " AS " & lstArgs(0) & ")")))
         sText = RewriteCalls(sText, "CAST", AddressOf RewriteCast)
         ' (SELECT ..) UNION (SELECT ..): SQLite takes no bracketed SELECT in a compound, but takes it as a FROM.
         If sText.TrimStart().StartsWith("(") Then sText = RewriteBracketedCompound(sText)
@@ -585,8 +587,10 @@ Friend Module SqlRewrites
         Select Case mtcAs.Groups(2).Value.ToUpperInvariant()
             Case "DATE"
                 Return "T_DATE(" & mtcAs.Groups(1).Value & ")"
-            Case "DATETIME", "SMALLDATETIME", "DATETIME2"
+            Case "DATETIME", "SMALLDATETIME", "DATETIME2", "DATETIMEOFFSET"
                 Return "T_DATETIME(" & mtcAs.Groups(1).Value & ")"
+            Case "TIME"
+                Return "T_TIME(" & mtcAs.Groups(1).Value & ")"
             Case "VARCHAR", "NVARCHAR", "CHAR", "NCHAR"
                 ' Text of CAST(v AS DECIMAL(p, s)): SQL Server writes s decimals (25 -> '25.00'), SQLite's number text none.
                 Dim mtcDecimal As Match = Regex.Match(mtcAs.Groups(1).Value, "^\s*CAST\s*\((.*)\bAS\s+(DECIMAL|NUMERIC)\s*\(\s*\d+\s*,\s*(\d+)\s*\)\s*\)\s*$", RX_OPT Or RegexOptions.Singleline)

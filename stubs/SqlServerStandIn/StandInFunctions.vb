@@ -15,7 +15,7 @@ Friend Module StandInFunctions
         _bRegistered = True
         For Each typFunction As Type In {GetType(FnGetDate), GetType(FnDateAdd), GetType(FnDateDiff), GetType(FnDatePart),
                                          GetType(FnRight), GetType(FnDate), GetType(FnDateTime), GetType(FnServerProperty), GetType(FnLike),
-                                         GetType(FnSysDateTimeOffset), GetType(FnNewID), GetType(FnDataLength), GetType(FnStuff)}
+                                         GetType(FnSysDateTimeOffset), GetType(FnNewID), GetType(FnDataLength), GetType(FnStuff), GetType(FnTime), GetType(FnStyle)}
             SqliteFunction.RegisterFunction(typFunction)
         Next
     End Sub
@@ -203,6 +203,43 @@ Friend Module StandInFunctions
         Protected Overrides Function Compute(args() As Object) As Object
             Dim dtValue As DateTime
             Return If(ArgDate(args(0), dtValue), CObj(SqlRewrites.DateText(dtValue)), DBNull.Value)
+        End Function
+    End Class
+
+    ''' <summary>CAST(x AS TIME): the time of day as HH:mm:ss.</summary>
+    <SqliteFunction(Name:="T_TIME", Arguments:=1, FuncType:=FunctionType.Scalar)>
+    Public Class FnTime
+        Inherits StandInFunction
+        Protected Overrides Function Compute(args() As Object) As Object
+            Dim dtValue As DateTime
+            Dim tsValue As TimeSpan
+            If TypeOf args(0) Is String AndAlso TimeSpan.TryParse(CStr(args(0)), CultureInfo.InvariantCulture, tsValue) Then Return tsValue.ToString("hh\:mm\:ss", CultureInfo.InvariantCulture)
+            Return If(ArgDate(args(0), dtValue), CObj(dtValue.ToString("HH:mm:ss", CultureInfo.InvariantCulture)), DBNull.Value)
+        End Function
+    End Class
+
+    ''' <summary>
+    ''' CONVERT(text type, value, style): a date or time in the style's form (101 MM/dd/yyyy, 102
+    ''' yyyy.MM.dd, 103 dd/MM/yyyy, 104 dd.MM.yyyy, 108 HH:mm:ss, 111 yyyy/MM/dd, 112 yyyyMMdd, 120
+    ''' and 121 yyyy-MM-dd HH:mm:ss[.fff]); a number in style 1 with thousands separated and two
+    ''' decimals; any other value as its text.
+    ''' </summary>
+    <SqliteFunction(Name:="T_STYLE", Arguments:=2, FuncType:=FunctionType.Scalar)>
+    Public Class FnStyle
+        Inherits StandInFunction
+        Protected Overrides Function Compute(args() As Object) As Object
+            If args(0) Is DBNull.Value Then Return DBNull.Value
+            Dim iStyle As Integer = Convert.ToInt32(args(1))
+            If TypeOf args(0) IsNot String Then
+                Dim dValue As Double = Convert.ToDouble(args(0), CultureInfo.InvariantCulture)
+                Return If(iStyle = 1, dValue.ToString("#,##0.00", CultureInfo.InvariantCulture), Convert.ToString(args(0), CultureInfo.InvariantCulture))
+            End If
+            Dim dicForms As New Dictionary(Of Integer, String) From {{101, "MM/dd/yyyy"}, {102, "yyyy.MM.dd"}, {103, "dd/MM/yyyy"}, {104, "dd.MM.yyyy"}, {108, "HH:mm:ss"},
+                                                                     {111, "yyyy/MM/dd"}, {112, "yyyyMMdd"}, {120, "yyyy-MM-dd HH:mm:ss"}, {121, "yyyy-MM-dd HH:mm:ss.fff"}}
+            Dim dtValue As DateTime
+            If Not dicForms.ContainsKey(iStyle) Then Return args(0)
+            If iStyle = 108 Then Return New FnTime().Invoke(New Object() {args(0)})
+            Return If(SqlRewrites.IsDateText(CStr(args(0))) AndAlso ArgDate(args(0), dtValue), CObj(dtValue.ToString(dicForms(iStyle), CultureInfo.InvariantCulture)), args(0))
         End Function
     End Class
 

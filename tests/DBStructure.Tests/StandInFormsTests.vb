@@ -510,6 +510,21 @@ Public Class StandInFormsTests
     End Sub
 
     <Fact>
+    Public Sub DataWizardSchedule_TakesUpTodaysSlotsWhoseTimeHasCome_NotThoseStillToCome()
+        ' Two data wizard reports scheduled for today's day of the month, one at midnight, one at the day's last second.
+        Dim lTaskIDs As Long() = {"00:00:00", "23:59:59"}.Select(Function(sTime)
+                                                                     Dim lTaskID As Long = Insert("INSERT INTO [TaskSchedule] ([TaskType], [ReferenceID], [Description], [Enabled]) VALUES (38, 0, @Time, 1)", New Hashtable From {{"@Time", sTime}})
+                                                                     Insert("INSERT INTO [TaskScheduleDayTime] ([TaskScheduleID], [SchedDay], [DayOfWeek], [TimeFrom]) VALUES (@TaskID, @Day, 0, @Time)",
+                                                                            New Hashtable From {{"@TaskID", lTaskID}, {"@Day", Today.Day}, {"@Time", sTime}})
+                                                                     Return lTaskID
+                                                                 End Function).ToArray
+        Call New DBStructure.cls_MELNEREX_Schedule(gtypConnection).ProcessMELNEREXSchedule()
+        ' The midnight one is taken up (run, or skipped as hours late); the other is left for later.
+        Assert.Equal({True, False}, lTaskIDs.Select(Function(lTaskID) CLng(gtypConnection.dbcConnector.GetDataSet("SELECT COUNT(*) FROM [TaskSchedule] WHERE [ID] = @ID AND ([DateLastRun] IS NOT NULL OR [DateLastRunSkipped] IS NOT NULL)",
+                                                                                                                   "Table", New Hashtable From {{"@ID", lTaskID}}).Tables(0).Rows(0)(0)) = 1))
+    End Sub
+
+    <Fact>
     Public Sub NewJob_TakesItsNumberOnAConnectionOfItsOwn_WhileTheJobsTransactionIsOpen()
         Insert("INSERT INTO [Param] ([Param], [Code], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES ('AUTO_NUMBER', 'COMMON_NUMBER', 4, 1, 'MFG_Job', 'JobNumber', 'J')", Nothing)
         Dim swWatch As Stopwatch = Stopwatch.StartNew()
