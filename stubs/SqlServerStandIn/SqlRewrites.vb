@@ -826,6 +826,11 @@ Friend Module SqlRewrites
             If Not mtcTop.Success Then Exit Do
             Dim sCount As String = mtcTop.Groups(1).Value & mtcTop.Groups(2).Value
             Dim iEnd As Integer = mtcTop.Index + mtcTop.Length
+            ' TOP 100 PERCENT is every row.
+            If mtcTop.Groups(3).Success AndAlso CInt(sCount) >= 100 Then
+                sText = sText.Substring(0, mtcTop.Index) & " " & sText.Substring(iEnd)
+                Continue Do
+            End If
             Dim iDepth As Integer = 0
             Dim iInsert As Integer = sText.Length
             For i As Integer = iEnd To sText.Length - 1

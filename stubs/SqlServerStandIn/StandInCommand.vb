@@ -1,7 +1,7 @@
 ' Stand-in for SQL Server and the MS Access engine on SQLite (Mono.Data.Sqlite): not a database server.
 ' A command runs a T-SQL batch: it splits it into statements (SqlRewrites), keeps DECLAREd
 ' variables, table variables (as temporary tables) and cursors, follows IF [NOT] EXISTS .. ELSE,
-' WHILE and BEGIN .. END, raises RAISERROR's errors, and hands each statement, rewritten, to SQLite. Result sets come back as DataTables through a DataTableReader. A CREATE FUNCTION or
+' WHILE and BEGIN .. END, raises RAISERROR's errors, runs ALTER VIEW as DROP and CREATE, and hands each statement, rewritten, to SQLite. Result sets come back as DataTables through a DataTableReader. A CREATE FUNCTION or
 ' CREATE PROCEDURE batch keeps its text in the database: a function is put in place of its calls,
 ' a procedure's statements run on EXEC with its arguments bound. A CREATE TABLE gets triggers
 ' that store its bit columns as SQL Server does; an INSERT without a column list gets the
@@ -230,11 +230,16 @@ Public Class StandInCommand
             Case Else
                 If Not bExecute Then Exit Select
                 Dim mtcAssign As Match = Regex.Match(sUnit, "^SELECT\s+(@\w+)\s*=\s*(.*)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+                Dim mtcAlterView As Match = Regex.Match(sUnit, "^ALTER\s+VIEW\s+(\S+)\s+AS\b", RegexOptions.IgnoreCase)
                 Dim mtcNumbering As Match = Regex.Match(sUnit, "^UPDATE\s+(\S+)\s+SET\s+(@\w+)\s*=\s*(\x02\d+\x02|\w+)\s*=(.*?)(\bWHERE\b.*)?$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
                 If mtcAssign.Success Then
                     ' SELECT @var = expression FROM ..: the last row's value.
                     Dim dtValue As DataTable = RunStatement(typState, "SELECT " & mtcAssign.Groups(2).Value, False)
                     If dtValue IsNot Nothing AndAlso dtValue.Rows.Count > 0 Then typState.Variables(mtcAssign.Groups(1).Value) = dtValue.Rows(dtValue.Rows.Count - 1)(0)
+                ElseIf mtcAlterView.Success Then
+                    ' ALTER VIEW v AS ..: SQLite only drops and creates a view.
+                    RunStatement(typState, "DROP VIEW IF EXISTS " & mtcAlterView.Groups(1).Value)
+                    RunStatement(typState, "CREATE VIEW " & mtcAlterView.Groups(1).Value & " AS " & sUnit.Substring(mtcAlterView.Length))
                 ElseIf mtcNumbering.Success Then
                     ' UPDATE t SET @v = c = expression [WHERE w]: row by row, c takes the expression with
                     ' @v as the row before left it, and @v takes c.

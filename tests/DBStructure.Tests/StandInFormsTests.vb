@@ -525,6 +525,19 @@ Public Class StandInFormsTests
     End Sub
 
     <Fact>
+    Public Sub DataWizardView_IsCreatedWithAllItsRows_AndChangedAgain()
+        For i As Integer = 1 To 101
+            Insert("INSERT INTO [WMS_BinLocation] ([Code], [WarehouseID]) VALUES (@Code, 1)", New Hashtable From {{"@Code", "B" & i.ToString("000")}})
+        Next
+        Dim typView As New DBStructure.cls_MELNEREX_View With {.Name = "Bins", .Description = "Bins", .Notes = "Every bin", .SQL_Statement = "SELECT TOP 100 PERCENT [Code] FROM [WMS_BinLocation] ORDER BY [Code]"}
+        Assert.True(DBStructure.clsMELNEREX_View.InsertMELNEREX_View(typView, gtypConnection), gchlHandler.GetMessageHistory())
+        Assert.Equal(101, gtypConnection.dbcConnector.GetDataSet("SELECT * FROM [_ivBins]").Tables(0).Rows.Count)
+        typView.SQL_Statement = "SELECT [Code], [WarehouseID] FROM [WMS_BinLocation] WHERE [Code] = 'B007'"
+        Assert.True(DBStructure.clsMELNEREX_View.UpdateMELNEREX_View(typView, gtypConnection), gchlHandler.GetMessageHistory())
+        Assert.Equal({"B007", "1"}, gtypConnection.dbcConnector.GetDataSet("SELECT * FROM [_ivBins]").Tables(0).Rows.Cast(Of DataRow).Single().ItemArray.Select(Function(o) o.ToString))
+    End Sub
+
+    <Fact>
     Public Sub NewJob_TakesItsNumberOnAConnectionOfItsOwn_WhileTheJobsTransactionIsOpen()
         Insert("INSERT INTO [Param] ([Param], [Code], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES ('AUTO_NUMBER', 'COMMON_NUMBER', 4, 1, 'MFG_Job', 'JobNumber', 'J')", Nothing)
         Dim swWatch As Stopwatch = Stopwatch.StartNew()
