@@ -192,6 +192,9 @@ Namespace DevExpress.XtraGrid
         Private Sub BindGrid()
             If _init > 0 Then Exit Sub
             Dim lst = GetList()
+            ' The view raises its focus events once the rows are bound, not from inside the DataGridView's binding.
+            Dim cv = TryCast(_mainView, ColumnView)
+            If cv IsNot Nothing Then cv._syncing += 1
             Try
                 If TypeOf _dataSource Is DataSet AndAlso lst IsNot Nothing Then
                     Grid.DataSource = lst
@@ -202,7 +205,11 @@ Namespace DevExpress.XtraGrid
                 End If
             Catch ex As Exception
                 Grid.DataSource = Nothing
+            Finally
+                If cv IsNot Nothing Then cv._syncing -= 1
             End Try
+            ' Mono's CurrencyManager opens an edit of the first row as it binds: no one is editing it yet.
+            If Grid.DataSource IsNot Nothing Then CType(Grid.BindingContext(Grid.DataSource, Grid.DataMember), CurrencyManager).EndCurrentEdit()
             If _mainView IsNot Nothing Then _mainView.OnDataSourceChanged()
         End Sub
 

@@ -6,7 +6,9 @@ Imports LANTAVIA.Enums
 ''' <summary>
 ''' Transport (job 24) on the stand-in: a consignment booked through the program's save, numbered
 ''' and read back, arrives at its depot and is split into its items, which go onto a new linehaul
-''' manifest; both are read back.
+''' manifest; both are read back. A consignment of two lines is priced from its customer's price
+''' card and costed for its carrier on the seed's pricing and costing codes; a proof of pickup is
+''' recorded.
 ''' </summary>
 Public Class TransportJobTests
 
@@ -69,6 +71,7 @@ Public Class TransportJobTests
         Assert.Equal({"CN00000001001", "CN00000001002", "CN00000001003"}, lstItems.Select(Function(i) i.Barcode))
         Assert.Equal({13.333333, 13.333333, 13.333334}, lstItems.Select(Function(i) Math.Round(i.Weight, 6)))
         Assert.Equal("S000001", clsTMS_Manifest.GetTMS_Manifest(typManifest.ID, gtypConnection).ManifestNumber)
+        Assert.True(clsTMS_Manifest.GetTMS_ManifestExists("S000001", gtypConnection))
         Dim dtbLines As DataTable = gtypConnection.dbcConnector.GetDataSet("SELECT L.[OrderPosition], L.[LineStatusID], L.[CNItemLineID], P.[StatusID], P.[OutProposedFlag] FROM [TMS_ManifestLine] AS L " &
                                                                            "INNER JOIN [TMS_ConsignmentPlanning] AS P ON P.[ID] = L.[PrevPlanningID] WHERE L.[ManifestID] = @ID ORDER BY L.[OrderPosition]", "Table",
                                                                            New Hashtable From {{"@ID", typManifest.ID}}).Tables(0)
@@ -82,4 +85,234 @@ Public Class TransportJobTests
         Assert.True(sMessages = "", sMessages)
     End Sub
 
+    ''' <summary>The client's start on a new database of this name, with no messages shown.</summary>
+    Private Shared Sub StartOnNewDatabase(ByVal sDatabase As String)
+        Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
+        For Each sFile As String In {".sqlite", ".sqlite-wal", ".sqlite-shm"}
+            File.Delete(Path.Combine(Environment.CurrentDirectory, sDatabase & sFile))
+        Next
+        Dim typServerInfo As New IniFile.cls_ServerInfo
+        typServerInfo.Databases.Add(New IniFile.cls_Database With {.ClientIPAddress = "127.0.0.1", .DatabaseName = sDatabase})
+        Assert.True(New IniFile.Processor(New CentralHandlerLibrary.Handler("Test", True, 0, False, "", "")).WriteIniFile(typServerInfo))
+        Assert.True(Mod_Start.Initialise())
+        gchlHandler.SuppressMessages = True
+        gchlHandler.GetMessageHistory()
+    End Sub
+
+    Private Shared Function Exec(ByVal sSQL As String, Optional ByVal htbParams As Hashtable = Nothing) As Long
+        Assert.True(gtypConnection.dbcConnector.ExecSQL(sSQL, htbParams), sSQL)
+        Return gtypConnection.dbcConnector.Identity
+    End Function
+
+    ''' <summary>
+    ''' A price card on the seed's pricing code sCode for the value lValue of its first table: one
+    ''' rate a unit (a kilogram, an item) from quantity 0.
+    ''' </summary>
+    Private Shared Sub AddPriceCard(ByVal sCode As String, ByVal lValue As Long, ByVal decRate As Decimal)
+        Dim lHeaderID As Long = Exec("INSERT INTO [PricingHeader] ([PricingCodeID], [PricingTableID_1]) SELECT [ID], @Value FROM [Param] WHERE [Param] = 'PRICING_CODE' AND [Code] = @Code",
+                                     New Hashtable From {{"@Code", sCode}, {"@Value", lValue}})
+        Dim lDateID As Long = Exec("INSERT INTO [PricingEffectiveDate] ([PricingHeaderID], [EffectiveDate]) VALUES (@Header, '2020-01-01')", New Hashtable From {{"@Header", lHeaderID}})
+        Exec("INSERT INTO [PricingQuantityBreak] ([PricingEffectiveDateID], [QtyFrom], [QtyTo], [ValuePerUnit]) VALUES (@Date, 0, 2147483647, @Rate)", New Hashtable From {{"@Date", lDateID}, {"@Rate", decRate}})
+    End Sub
+
+    ''' <summary>
+    ''' What a user enters before booking: two depots with their areas, the GST tax as the default,
+    ''' a customer and a carrier (costed at piece rate plus freight), and their price cards: 0.50 a
+    ''' kilogram for the customer, 5.00 an item for the carrier. Gives the carrier's subcontractor ID.
+    ''' </summary>
+    Private Shared Function SetUpCustomerAndCarrier() As Long
+        For Each sDepot As String In {"SYD", "MEL"}
+            Dim lDepotID As Long = Exec("INSERT INTO [TMS_Depot] ([Code], [Name]) VALUES (@Code, @Code)", New Hashtable From {{"@Code", sDepot}})
+            Exec("INSERT INTO [PickupDeliveryArea] ([Code], [Description], [DepotID]) VALUES (@Code, @Code, @DepotID)", New Hashtable From {{"@Code", sDepot}, {"@DepotID", lDepotID}})
+        Next
+        Dim lTaxID As Long = Exec("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TAX', 'GST', 'Goods and services tax', 10)")
+        Exec("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [FlagField1]) VALUES ('BAS_DEFAULT_TAX', 'BAS_GST', 'Default tax', @Tax, 1)", New Hashtable From {{"@Tax", lTaxID}})
+        Dim lDebtorID As Long = Exec("INSERT INTO [Debtor] ([DebtorNo], [DebtorName]) VALUES ('CUST1', 'First customer')")
+        Dim lCreditorID As Long = Exec("INSERT INTO [Creditor] ([Code], [Name]) VALUES ('CARRIER1', 'First carrier')")
+        Dim lSubcontractorID As Long = Exec("INSERT INTO [TMS_Subcontractor] ([CreditorID], [WebAddress], [CostCalculationMethodPID]) SELECT @Creditor, '', [ID] FROM [Param] WHERE [Param] = 'SUBCON_COST_CALC_METHOD' AND [NumField1] = @Method",
+                                            New Hashtable From {{"@Creditor", lCreditorID}, {"@Method", CInt(eSubcontractorCostCalculationMethod.PieceRateChargesPlusFreight)}})
+        AddPriceCard("GENERAL", lDebtorID, 0.5D)
+        AddPriceCard("TRANSPORT_DEFAULT", lSubcontractorID, 5D)
+        Return lSubcontractorID
+    End Function
+
+    ''' <summary>A consignment of the first customer from Sydney to Melbourne: 3 cartons of 40 kg and a pallet of 200 kg.</summary>
+    Private Shared Function BookTwoLines() As cls_TMS_Consignment
+        Dim typConsignment As New cls_TMS_Consignment With {.Consignment_Date = Today, .PickupDate = Today, .DeliveryDate = Today.AddDays(1), .DebtorID = 1, .SenderName = "Sender", .ReceiverName = "Receiver",
+                                                            .SenderAddress = New cls_Address With {.Address = "1 George St", .Suburb = "Sydney", .Postcode = "2000"},
+                                                            .ReceiverAddress = New cls_Address With {.Address = "1 Collins St", .Suburb = "Melbourne", .Postcode = "3000"},
+                                                            .SenderAreaID = 1, .ReceiverAreaID = 2, .EnteredByID = gchlHandler.UserID, .DateEntered = Now, .LastUserID = gchlHandler.UserID, .LastUpdated = Now,
+                                                            .ConsignmentLines = {New cls_TMS_ConsignmentLine With {.LineNumber = "1", .Description = "Cartons", .Items = 3, .Weight = 40},
+                                                                                 New cls_TMS_ConsignmentLine With {.LineNumber = "2", .Description = "Pallet", .Items = 1, .Weight = 200}}}
+        clsConsignment.PopulateAreaDepots(typConsignment, gtypConnection, False)
+        Assert.True(clsConsignment.InsertConsignment(typConsignment, gtypConnection))
+        Return clsConsignment.GetConsignment(typConsignment.ID, gtypConnection, False, True)
+    End Function
+
+    <Fact>
+    Public Sub TwoLineConsignment_IsPricedFromThePriceCard_AndCostedForItsCarrier()
+        StartOnNewDatabase("TransportPricingTest")
+        Dim lSubcontractorID As Long = SetUpCustomerAndCarrier()
+        Dim typConsignment As cls_TMS_Consignment = BookTwoLines()
+
+        Assert.True(clsPricingInstance.GetConsignmentPricing(gtypConnection).ConsignmentPricing(typConsignment))
+
+        ' 40 kg and 200 kg at 0.50 a kilogram.
+        Assert.Equal({20D, 100D}, typConsignment.ConsignmentLines.Select(Function(l) l.LineTotal))
+        Assert.Equal(120D, typConsignment.SubTotal)
+        Assert.Equal(YesNoType.Yes, typConsignment.PricedOK)
+
+        clsConsignment.PopulateSubcontractorCalcMethod(typConsignment, lSubcontractorID, gtypConnection)
+        Dim typCosting As New clsTransportMainCosting(gtypConnection) With {.Consignment = typConsignment}
+        Assert.True(typCosting.Calculate())
+        ' Four items at 5.00 each, saved as the consignment's subcontractor cost.
+        Assert.Equal(20D, typCosting.CarrierCost)
+        Assert.Equal(20D, clsConsignmentCost.GetTMS_ConsignmentCost(typConsignment.ID, False, gtypConnection).SubContractorCost)
+        Dim sMessages As String = gchlHandler.GetMessageHistory()
+        Assert.True(sMessages = "", sMessages)
+    End Sub
+
+    ''' <summary>
+    ''' The consignment at the Sydney depot, split into its items, which go onto a new manifest of
+    ''' type eType from Sydney to the depot lToDepotID for the carrier lSubcontractorID (0 for none),
+    ''' with a vehicle type and a truck; gives the manifest.
+    ''' </summary>
+    Private Shared Function ManifestOf(ByVal typConsignment As cls_TMS_Consignment, ByVal eType As e_ManifestType, ByVal lToDepotID As Long, ByVal lSubcontractorID As Long) As cls_TMS_Manifest
+        Dim typTracking As New clsTrackingParams(gtypConnection)
+        Exec("INSERT INTO [TMS_ConsignmentPlanning] ([ConsignmentID], [CNItemLineID], [LocationReferenceTypeID], [LocationReferenceID], [StatusID], [InActualFlag], [LastMovementDate]) VALUES (@ID, 0, @DepotType, 1, @AtDepot, 1, @Date)",
+             New Hashtable From {{"@ID", typConsignment.ID}, {"@DepotType", typTracking.DepotLocationID}, {"@Date", Now}, {"@AtDepot", clsParamVar.GetID(gtypConnection, "TRACKING_STATUS", e_TrackingStatus.eAtDepot)}})
+        Assert.True(clsConsignmentPlanning.SplitConsignment(typConsignment.ID, False, gtypConnection))
+        Dim typManifest As New cls_TMS_Manifest With {.FromDepotID = 1, ._FromDepotCode = "SYD", .ToDepotID = lToDepotID, .DateEntered = Today, .EstStartDateTime = Today, .EstFinishDateTime = Today.AddDays(1), .SubcontractorID = lSubcontractorID,
+                                                      .VehicleTypeID = Exec("INSERT INTO [TMS_VehicleType] ([Code], [Description]) VALUES ('RIGID', 'Rigid truck')"),
+                                                      .StatusID = clsParamVar.GetID(gtypConnection, "MANIFEST_STATUS", e_ManifestStatus.NEW_MANIFEST)}
+        Assert.True(clsTMS_Manifest.InsertTMS_Manifest(typManifest, gtypConnection))
+        Exec("INSERT INTO [TMS_ManifestFleet] ([FleetID], [ManifestID]) SELECT @Fleet, @ID", New Hashtable From {{"@ID", typManifest.ID}, {"@Fleet", Exec("INSERT INTO [Fleet] ([FleetNo], [FleetStatusID]) VALUES ('TRUCK' || @ID, @Available)",
+             New Hashtable From {{"@ID", typManifest.ID}, {"@Available", clsParamVar.GetID(gtypConnection, "VEHICLE_STATUS", eFleetStatus.Available)}})}})
+        Dim lstPlanningIDs As List(Of Long) = gtypConnection.dbcConnector.GetDataSet("SELECT [ID] FROM [TMS_ConsignmentPlanning] WHERE [ConsignmentID] = @ID AND [InActualFlag] = 1 AND [CNItemLineID] > 0", "Table",
+                                                                                     New Hashtable From {{"@ID", typConsignment.ID}}).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) CLng(r("ID"))).ToList
+        Assert.True(clsTMS_Manifest.SetConsignmentToManifest(1, lstPlanningIDs, typManifest.ID, 0, eType, typTracking, gtypConnection))
+        Return clsTMS_Manifest.GetTMS_Manifest(typManifest.ID, gtypConnection)
+    End Function
+
+    ''' <summary>The enum values of the manifest's line statuses, in line order.</summary>
+    Private Shared Function LineStatuses(ByVal lManifestID As Long) As Integer()
+        Return gtypConnection.dbcConnector.GetDataSet("SELECT [Param].[NumField1] FROM [TMS_ManifestLine] INNER JOIN [Param] ON [Param].[ID] = [TMS_ManifestLine].[LineStatusID] WHERE [ManifestID] = @ID ORDER BY [TMS_ManifestLine].[ID]",
+                                                      "Table", New Hashtable From {{"@ID", lManifestID}}).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) CInt(r(0))).ToArray
+    End Function
+
+    <Fact(Skip:="Waits for the stand-in to run an UPDATE .. FROM whose target is joined after the first source, with a LEFT JOIN after it (clsTMS_Manifest.3.vb GetSQL_MainManifestContainerLinesToActive, which every SetManifestToInTransit sends)")>
+    Public Sub Manifest_GoesInTransit_Arrives_AndIsCompleted()
+        StartOnNewDatabase("TransportManifestRunTest")
+        SetUpCustomerAndCarrier()
+        Dim typManifest As cls_TMS_Manifest = ManifestOf(BookTwoLines(), e_ManifestType.Line_Haul, 2, 0)
+
+        Assert.True(clsTMS_Manifest.SetManifestToInTransit(gtypConnection, typManifest.ID), gchlHandler.GetMessageHistory())
+        Assert.Equal(CInt(e_ManifestStatus.InTransit), clsParamVar.GetEnum(gtypConnection, "MANIFEST_STATUS", clsTMS_Manifest.GetTMS_Manifest(typManifest.ID, gtypConnection).StatusID))
+        Assert.All(LineStatuses(typManifest.ID), Sub(iStatus) Assert.Equal(CInt(e_TrackingStatus.Active), iStatus))
+        ' Each item has its next leg proposed at the Melbourne depot.
+        Assert.Equal(4, gtypConnection.dbcConnector.GetDataSet("SELECT * FROM [TMS_ConsignmentPlanning] AS P INNER JOIN [TMS_ManifestLine] AS L ON L.[NextPlanningID] = P.[ID] WHERE P.[LocationReferenceID] = 2 AND P.[InProposedFlag] = 1").Tables(0).Rows.Count)
+
+        Assert.True(clsTMS_Manifest.SetManifestToArrived(typManifest.ID, gtypConnection), gchlHandler.GetMessageHistory())
+        Assert.True(clsTMSPOD.AutoCompleteManifests(New List(Of Long) From {typManifest.ID}, gtypConnection), gchlHandler.GetMessageHistory())
+        Assert.Equal(CInt(e_ManifestStatus.Completed), clsParamVar.GetEnum(gtypConnection, "MANIFEST_STATUS", clsTMS_Manifest.GetTMS_Manifest(typManifest.ID, gtypConnection).StatusID))
+        Assert.All(LineStatuses(typManifest.ID), Sub(iStatus) Assert.Equal(CInt(e_TrackingStatus.Completed), iStatus))
+        Dim sMessages As String = gchlHandler.GetMessageHistory()
+        Assert.True(sMessages = "", sMessages)
+    End Sub
+
+    <Fact>
+    Public Sub NotDeliveredItem_GoesBackInTransit_WithItsNextLegProposedAtTheRunsDepot()
+        StartOnNewDatabase("TransportRedeliveryTest")
+        SetUpCustomerAndCarrier()
+        Dim typRunsheet As cls_TMS_Manifest = ManifestOf(BookTwoLines(), e_ManifestType.Delivery, 1, 0)
+        Assert.True(clsTMS_Manifest.SetManifestLinesTrackingStatusTo(typRunsheet.ID, e_TrackingStatus.NotDelivered, e_TrackingStatus.Ready, e_ManifestType.Delivery, gtypConnection))
+        Dim lLineID As Long = CLng(gtypConnection.dbcConnector.GetDataSet("SELECT MIN([ID]) FROM [TMS_ManifestLine]").Tables(0).Rows(0)(0))
+
+        clsTMS_Manifest.SetNotDeliveredLineToInTransit(lLineID, New clsTrackingParams(gtypConnection), gtypConnection, False)
+
+        Assert.Equal({CInt(e_TrackingStatus.Active), CInt(e_TrackingStatus.NotDelivered), CInt(e_TrackingStatus.NotDelivered), CInt(e_TrackingStatus.NotDelivered)}, LineStatuses(typRunsheet.ID))
+        ' The line's next leg: a new planning record proposed at the run's depot, which the batch found through the INSERT's OUTPUT.
+        Assert.Equal(1, gtypConnection.dbcConnector.GetDataSet("SELECT * FROM [TMS_ConsignmentPlanning] AS P INNER JOIN [TMS_ManifestLine] AS L ON L.[NextPlanningID] = P.[ID] " &
+                                                               "WHERE L.[ID] = " & lLineID & " AND P.[LocationReferenceID] = 1 AND P.[InProposedFlag] = 1 AND P.[CNItemLineID] = L.[CNItemLineID]").Tables(0).Rows.Count)
+        Dim sMessages As String = gchlHandler.GetMessageHistory()
+        Assert.True(sMessages = "", sMessages)
+    End Sub
+
+    <Fact>
+    Public Sub Manifest_IsCostedForItsCarrier()
+        StartOnNewDatabase("TransportManifestCostTest")
+        Dim lSubcontractorID As Long = SetUpCustomerAndCarrier()
+        Dim typManifest As cls_TMS_Manifest = ManifestOf(BookTwoLines(), e_ManifestType.Line_Haul, 2, lSubcontractorID)
+
+        Dim typCosting As New clsTransportMainCosting(gtypConnection) With {.Manifest = typManifest}
+        Dim bCosted As Boolean = typCosting.Calculate()
+        Dim sMessages As String = gchlHandler.GetMessageHistory()
+        Assert.True(bCosted, sMessages)
+        Assert.Equal(20D, typCosting.CarrierCost)
+        Assert.True(sMessages = "", sMessages)
+    End Sub
+
+    <Fact>
+    Public Sub ConsignmentForACustomerOrder_NeedsItsReceiversLatestConfirmation_BeforeItsRun()
+        StartOnNewDatabase("TransportPreDeliveryTest")
+        SetUpCustomerAndCarrier()
+        Dim typConsignment As cls_TMS_Consignment = BookTwoLines()
+        Dim typManifest As cls_TMS_Manifest = ManifestOf(typConsignment, e_ManifestType.Consignment, 1, 0)
+        ' The receiver confirms deliveries in advance; the consignment carries customer order SO1.
+        Dim lReceiverID As Long = Exec("INSERT INTO [SenderReceiver] ([Code], [Name], [PreDeliveryConfirmation]) VALUES ('RCV1', 'Receiver', 1)")
+        Dim lOrderID As Long = Exec("INSERT INTO [CustomerOrder] ([OrderNo], [BackOrderNo]) VALUES ('SO1', '0')")
+        Exec("UPDATE [TMS_CNItemLine] SET [CustomerOrderLineID] = @Line", New Hashtable From {{"@Line", Exec("INSERT INTO [CustomerOrderLine] ([CustomerOrderID]) VALUES (@Order)", New Hashtable From {{"@Order", lOrderID}})}})
+        Exec("UPDATE [TMS_Consignment] SET [ReceiverID] = @Receiver", New Hashtable From {{"@Receiver", lReceiverID}})
+        Dim sDocuments As String = ""
+        Assert.False(clsPreDeliveryConfirmation.ValidatePrePickupDelivConfirmation(typManifest.ID, sDocuments, gtypConnection))
+        Assert.Equal(typConsignment.Consignment_Number & vbTab & "Cust. Order" & vbTab & "SO1-0" & vbNewLine, sDocuments)
+
+        ' A completed confirmation for a date in the run's range, then a later one still pending: the later one counts.
+        Dim lConfirmationID As Long = Exec("INSERT INTO [TMS_PreDeliveryConfirmation] ([ManifestID], [SenderReceiverID]) VALUES (@Manifest, @Receiver)", New Hashtable From {{"@Manifest", typManifest.ID}, {"@Receiver", lReceiverID}})
+        Dim sConfirm As String = "INSERT INTO [TMS_PreDeliveryConfirmationLine] ([PreDeliveryConfirmationID], [ReferenceTableID], [ReferenceTableTypeID], [ConfirmResultID], [ConfirmedDeliveryDate], [DateCreated]) " &
+                                 "SELECT @Confirmation, @Order, 1, [ID], @Today, @Created FROM [Param] WHERE [Param] = 'PREDELIVERY_CONFIRM_RESULT' AND [NumField1] = @Result"
+        For Each eResult As enumResult In {enumResult.Complete, enumResult.Pending}
+            Exec("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PREDELIVERY_CONFIRM_RESULT', @Result, @Result, @Result)", New Hashtable From {{"@Result", CInt(eResult)}})
+        Next
+        Exec(sConfirm, New Hashtable From {{"@Confirmation", lConfirmationID}, {"@Order", lOrderID}, {"@Today", Today}, {"@Created", Now.AddHours(-1)}, {"@Result", CInt(enumResult.Complete)}})
+        Assert.True(clsPreDeliveryConfirmation.ValidatePrePickupDelivConfirmation(typManifest.ID, sDocuments, gtypConnection))
+        Exec(sConfirm, New Hashtable From {{"@Confirmation", lConfirmationID}, {"@Order", lOrderID}, {"@Today", Today}, {"@Created", Now}, {"@Result", CInt(enumResult.Pending)}})
+        Assert.False(clsPreDeliveryConfirmation.ValidatePrePickupDelivConfirmation(typManifest.ID, sDocuments, gtypConnection))
+    End Sub
+
+    <Fact>
+    Public Sub CarrierWhosePostageIsPaid_IsReadBackSo()
+        StartOnNewDatabase("TransportCarrierTest")
+        Dim lSubcontractorID As Long = SetUpCustomerAndCarrier()
+        Assert.Equal(YesNoType.No, clsSubcontractor.GetSubcontractor(lSubcontractorID, gtypConnection).PostagePaid)
+        Exec("UPDATE [TMS_Subcontractor] SET [PostagePaid] = 1")
+        Assert.Equal(YesNoType.Yes, clsSubcontractor.GetSubcontractor(lSubcontractorID, gtypConnection).PostagePaid)
+    End Sub
+
+    <Fact>
+    Public Sub BookingReference_IsFoundOnceSaved()
+        StartOnNewDatabase("TransportBookingTest")
+        SetUpCustomerAndCarrier()
+        Dim typConsignment As cls_TMS_Consignment = BookTwoLines()
+
+        Assert.True(clsTMS_ConsignmentBookingReference.InsertTMS_ConsignmentBookingReference(New cls_TMS_ConsignmentBookingReference With {.ConsignmentID = typConsignment.ID, .BookingReference = "BK-1001", .LastUpdated = Now}, CType(gtypConnection, clsConnectionVars)))
+
+        Assert.True(clsTMS_ConsignmentBookingReference.IsExist_TMS_ConsignmentBookingReference("BK-1001", CType(gtypConnection, clsConnectionVars)))
+        Assert.False(clsTMS_ConsignmentBookingReference.IsExist_TMS_ConsignmentBookingReference("BK-1002", CType(gtypConnection, clsConnectionVars)))
+    End Sub
+
+    <Fact>
+    Public Sub ProofOfPickup_IsRecorded_AndOneWithoutItsReasonNoteIsRefused()
+        StartOnNewDatabase("TransportPOPTest")
+        SetUpCustomerAndCarrier()
+        Dim typConsignment As cls_TMS_Consignment = BookTwoLines()
+
+        Assert.True(clsTMSPOP.InsertTMS_POP(New cls_TMSPOP With {.ConsignmentID = typConsignment.ID, .ReasonNote = "Picked up at the dock", .DateTime = Now, .DateArrived = Now}, gtypConnection))
+        Assert.Equal("Picked up at the dock", gtypConnection.dbcConnector.GetDataSet("SELECT [ReasonNote] FROM [TMS_POP] WHERE [ConsignmentID] = " & typConsignment.ID).Tables(0).Rows(0)(0))
+
+        ' The class's own check refuses an empty reason note: nothing is written and the save fails.
+        Assert.False(clsTMSPOP.InsertTMS_POP(New cls_TMSPOP With {.ConsignmentID = typConsignment.ID, .DateTime = Now}, gtypConnection))
+        Assert.Contains("[ReasonNote] cannot be empty.", gchlHandler.GetMessageHistory())
+        Assert.Equal(1, gtypConnection.dbcConnector.GetDataSet("SELECT * FROM [TMS_POP]").Tables(0).Rows.Count)
+    End Sub
 End Class
