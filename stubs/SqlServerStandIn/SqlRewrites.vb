@@ -755,10 +755,13 @@ Friend Module SqlRewrites
         Dim lstSources As List(Of TableSource) = SplitSources(sFrom)
         If lstSources.Skip(1).Any(Function(typJoin) typJoin.JoinWord.StartsWith("LEFT")) AndAlso
            lstSources.Skip(1).All(Function(typJoin) typJoin.JoinWord.StartsWith("LEFT") OrElse typJoin.JoinWord = "JOIN" OrElse typJoin.JoinWord = "INNER JOIN") Then
-            Dim sFirstName As String = "", sFirstAlias As String = ""
-            SourceNames(lstSources(0).Source, sFirstName, sFirstAlias)
-            If Not PlainName(sFirstAlias, mskSQL).Equals(PlainName(sTarget, mskSQL), StringComparison.OrdinalIgnoreCase) Then Return sText
-            Return RewriteUpdateLeftJoin(sFirstName, sFirstAlias, sSets, lstSources, If(iWhere < 0, "", " WHERE " & sText.Substring(iWhere + 5)))
+            Dim iTarget As Integer = lstSources.FindIndex(Function(typSource)
+                                                             Dim sName As String = "", sAlias As String = ""
+                                                             SourceNames(typSource.Source, sName, sAlias)
+                                                             Return PlainName(sAlias, mskSQL).Equals(PlainName(sTarget, mskSQL), StringComparison.OrdinalIgnoreCase)
+                                                         End Function)
+            If iTarget < 0 OrElse lstSources(iTarget).JoinWord.StartsWith("LEFT") Then Return sText
+            Return RewriteUpdateLeftJoin(lstSources, iTarget, sSets, If(iWhere < 0, "", sText.Substring(iWhere + 5)))
         End If
         For Each typSource As TableSource In lstSources
             If typSource.JoinWord <> "" AndAlso typSource.JoinWord <> "JOIN" AndAlso typSource.JoinWord <> "INNER JOIN" Then Return sText
@@ -794,13 +797,22 @@ Friend Module SqlRewrites
     End Function
 
     ''' <summary>
-    ''' UPDATE t SET a = e FROM t LEFT JOIN x ON c [INNER JOIN ..] .. WHERE w becomes UPDATE t SET a =
-    ''' (SELECT e FROM (SELECT 1) LEFT JOIN x ON c .. WHERE w) WHERE EXISTS (SELECT 1 FROM (SELECT 1)
-    ''' LEFT JOIN x ON c .. WHERE w): each row of t that the joins and w keep gets its value of e, with
-    ''' x's columns NULL where nothing joins, as in SQL Server. t is the first source.
+    ''' UPDATE t SET a = e FROM s LEFT JOIN x ON c [INNER JOIN t ON ct] .. WHERE w becomes UPDATE t SET
+    ''' a = (SELECT e FROM s LEFT JOIN x ON c .. WHERE ct AND w) WHERE EXISTS (SELECT 1 FROM s LEFT JOIN
+    ''' x ON c .. WHERE ct AND w), the other sources read for each row of t (with t the first source, s
+    ''' is (SELECT 1)): each row of t that the joins and w keep gets its value of e, with x's columns
+    ''' NULL where nothing joins, as in SQL Server.
     ''' </summary>
-    Private Function RewriteUpdateLeftJoin(ByVal sName As String, ByVal sAlias As String, ByVal sSets As String, ByVal lstSources As List(Of TableSource), ByVal sWhere As String) As String
-        Dim sJoins As String = String.Join(" ", lstSources.Skip(1).Select(Function(typSource) typSource.JoinWord & " " & typSource.Source & " ON " & typSource.Condition))
+    Private Function RewriteUpdateLeftJoin(ByVal lstSources As List(Of TableSource), ByVal iTarget As Integer, ByVal sSets As String, ByVal sWhere As String) As String
+        Dim sName As String = "", sAlias As String = ""
+        SourceNames(lstSources(iTarget).Source, sName, sAlias)
+        Dim lstConditions As New List(Of String)
+        Dim lstJoins As List(Of TableSource) = lstSources.Where(Function(typSource, i) i > 0 AndAlso i <> iTarget).ToList()
+        Dim sFrom As String = If(iTarget = 0, "(SELECT 1) AS StandIn_One", lstSources(0).Source) & " " &
+                              String.Join(" ", lstJoins.Select(Function(typSource) typSource.JoinWord & " " & typSource.Source & If(typSource.Condition Is Nothing, "", " ON " & typSource.Condition)))
+        If iTarget > 0 AndAlso lstSources(iTarget).Condition IsNot Nothing Then lstConditions.Add(lstSources(iTarget).Condition)
+        If sWhere.Trim() <> "" Then lstConditions.Add(sWhere)
+        sFrom &= If(lstConditions.Count = 0, "", " WHERE (" & String.Join(") AND (", lstConditions) & ")")
         Dim sbSets As New StringBuilder
         Dim iSetStart As Integer = 0
         Dim iComma As Integer
@@ -809,11 +821,11 @@ Friend Module SqlRewrites
             Dim sSet As String = If(iComma < 0, sSets.Substring(iSetStart), sSets.Substring(iSetStart, iComma - iSetStart))
             Dim iEquals As Integer = sSet.IndexOf("="c)
             Dim sColumn As String = Regex.Replace(sSet.Substring(0, iEquals), "^\s*(\x02\d+\x02|\w+)\s*\.\s*", " ")
-            sbSets.Append(sColumn & "= (SELECT " & sSet.Substring(iEquals + 1) & " FROM (SELECT 1) AS StandIn_One " & sJoins & sWhere & ")").Append(If(iComma < 0, "", ","))
+            sbSets.Append(sColumn & "= (SELECT " & sSet.Substring(iEquals + 1) & " FROM " & sFrom & ")").Append(If(iComma < 0, "", ","))
             iSetStart = iComma + 1
         Loop While iComma >= 0
         Return "UPDATE " & sName & If(sAlias.Equals(sName, StringComparison.OrdinalIgnoreCase), "", " AS " & sAlias) & " SET " & sbSets.ToString() &
-               " WHERE EXISTS (SELECT 1 FROM (SELECT 1) AS StandIn_One " & sJoins & sWhere & ")"
+               " WHERE EXISTS (SELECT 1 FROM " & sFrom & ")"
     End Function
 
     ''' <summary>DELETE [FROM] t FROM t JOIN .. WHERE w becomes DELETE FROM t WHERE rowid IN (SELECT t.rowid FROM t JOIN .. WHERE w).</summary>
