@@ -433,6 +433,108 @@ Public Class StandInFormsTests
     End Sub
 
     <Fact>
+    Public Sub ManifestEmptied_ReopensEachLinesPreviousLeg_AndDropsTheLegsPlannedAfterIt()
+        Dim lStatus As Func(Of Integer, Long) = Function(iStatus) DBStructure.clsParamVar.GetID(gtypConnection, "TRACKING_STATUS", iStatus, ReturnTypes.NumField1, False)
+        Dim lDepot As Long = DBStructure.clsParamVar.GetID(gtypConnection, "TRACKING_LOCATION", e_LocationReferenceType.Warehouse_Depot, ReturnTypes.NumField1, False)
+        ' A delivery line from the depot leg (out on the manifest) to the receiver's leg, and the leg planned after that.
+        Dim lManifestID As Long = Insert("INSERT INTO [TMS_Manifest] ([StatusID]) VALUES (0)", Nothing)
+        Dim sPlanning As String = "INSERT INTO [TMS_ConsignmentPlanning] ([LocationReferenceTypeID], [StatusID], [OutProposedFlag], [OutActualFlag]) VALUES (@Location, @Status, 1, 1)"
+        Dim lDepotLeg As Long = Insert(sPlanning, New Hashtable From {{"@Location", lDepot}, {"@Status", lStatus(e_TrackingStatus.Active)}})
+        Dim lReceiverLeg As Long = Insert(sPlanning, New Hashtable From {{"@Location", lDepot}, {"@Status", lStatus(e_TrackingStatus.Proposed)}})
+        Dim sLine As String = "INSERT INTO [TMS_ManifestLine] ([ManifestID], [ManifestType], [LineStatusID], [PrevPlanningID], [NextPlanningID]) VALUES (@Manifest, @Type, @Status, @Prev, @Next)"
+        Insert(sLine, New Hashtable From {{"@Manifest", lManifestID}, {"@Type", CInt(e_TrackingLocation.Delivery)}, {"@Status", lStatus(e_TrackingStatus.Proposed)}, {"@Prev", lDepotLeg}, {"@Next", lReceiverLeg}})
+        Insert(sLine, New Hashtable From {{"@Manifest", 0}, {"@Type", CInt(e_TrackingLocation.Delivery)}, {"@Status", lStatus(e_TrackingStatus.Proposed)}, {"@Prev", lReceiverLeg}, {"@Next", 0}})
+
+        Assert.True(DBStructure.clsTMS_Manifest.RemoveAllConsignmentFromManifest(lManifestID, gtypConnection, False, False), gchlHandler.GetMessageHistory())
+        Assert.Equal(0, gtypConnection.dbcConnector.GetDataSet("SELECT [ID] FROM [TMS_ManifestLine]").Tables(0).Rows.Count)
+        Dim dtLegs As DataTable = gtypConnection.dbcConnector.GetDataSet("SELECT [ID], [StatusID], [OutProposedFlag], [OutActualFlag] FROM [TMS_ConsignmentPlanning]").Tables(0)
+        Assert.Equal({lDepotLeg & " " & lStatus(e_TrackingStatus.Ready) & " 0 0"}, dtLegs.Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray)))
+    End Sub
+
+    <Fact>
+    Public Sub LabelsVerifiedForAManifest_DespatchItsPickedOrder_WhenTheClientSaysSo()
+        Assert.True(gsecSecurity.Login("admin", "admin", False))
+        ' Ten in bin A-01; an order of four picked from them, on a consignment on a manifest.
+        Dim lPrincipalID As Long = Insert("INSERT INTO [WMS_Principal] ([CustomerID]) VALUES (0)", Nothing)
+        Dim lWarehouseID As Long = Insert("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES ('WH1', 'WH1')", Nothing)
+        Dim lBinID As Long = Insert("INSERT INTO [WMS_BinLocation] ([Code], [Description], [WarehouseID]) VALUES ('A-01', 'A-01', @WarehouseID)", New Hashtable From {{"@WarehouseID", lWarehouseID}})
+        Dim lProductID As Long = Insert("INSERT INTO [Product] ([Code], [ShortDescription], [LongDescription]) VALUES ('BOLT', 'BOLT', 'BOLT')", Nothing)
+        Assert.True(DBStructure.clsProductWarehouse.InsertWMS_ProdWH(gtypConnection, New cls_WMS_ProdWH With {.ProductID = lProductID, .WarehouseID = lWarehouseID, .PrincipalID = lPrincipalID, .Active = YesNoType.Yes}))
+        Assert.True(DBStructure.clsStockAdjustment.SaveStockAdjustment({New cls_WMS_StockTransaction With {
+            .PrincipalID = lPrincipalID, .WarehouseID = lWarehouseID, .ProductID = lProductID, .BinLocationID = lBinID, .Qty = 10, .TransactionQty = 10,
+            .TransactionType = StockTransType.STOCKADJUST, .TransactionDate = Now, .DocumentDate = Today, .UserID = gchlHandler.UserID, .Reference = "Count"}}, gtypConnection))
+        Dim typOrder As New cls_CustomerOrder With {.OrderNo = "CO1", .PrincipalID = lPrincipalID, .WarehouseID = lWarehouseID, .OrderDate = Today, .DeliveryDate = Today,
+            .DateEntered = Now, .LastUpdated = Now, .WasPicked = YesNoType.Yes, .DeliveryRequired = YesNoType.No,
+            .OperationalStatusID = DBStructure.clsCustomerOrderPhysicalStatusVariables.GetStatusID(eCustOrdPhysicalStatus.Picked, gtypConnection)}
+        typOrder.CustomerOrderLines.Add(New cls_CustomerOrderLine With {.LineNumber = "1", .ProductID = lProductID, .QtyOrdered = 4, .SOHQuantity = 4, .QtyShipped = 4})
+        With gtypConnection.dbcConnector
+            Assert.True(.BeginTransaction())
+            Assert.True(.ExecTransaction(DBStructure.clsCustomerOrder.GetSQL_Insert_CustomerOrder(typOrder, gtypConnection)))
+            typOrder.ID = .Identity
+            Assert.True(DBStructure.clsCustomerOrder.UpdateCustomerOrder(typOrder, False, False, gtypConnection, Nothing, True))
+            Assert.True(DBStructure.clsCustomerOrderBatchDetail.SaveCustomerOrderBatchDetais(New List(Of cls_CustomerOrderBatchDetail) From {New cls_CustomerOrderBatchDetail With {
+                .CustomerOrderID = typOrder.ID, .CustomerOrderLineID = typOrder.CustomerOrderLines(0).ID, .ProductID = lProductID, .QtyShipped = 4, .SOHQtyShipped = 4, .PickedFlag = YesNoType.Yes,
+                .ProdWHBatchBinID = CLng(gtypConnection.dbcConnector.GetDataSet("SELECT [ID] FROM [WMS_ProdWHBatchBin]").Tables(0).Rows(0)(0))}}, gtypConnection))
+            Assert.True(.CommitTransaction())
+        End With
+        Dim htValues As New Hashtable From {{"@OrderID", typOrder.ID}, {"@LineID", typOrder.CustomerOrderLines(0).ID}, {"@UserID", gchlHandler.UserID},
+                                            {"@Yes", DBStructure.clsParamVar.GetID(gtypConnection, "YESNO", YesNoType.Yes)}, {"@Type", CInt(eServerQueueReferenceType.LabelVerification)}}
+        htValues("@ConsignmentID") = Insert("INSERT INTO [TMS_Consignment] ([CustomerOrderID]) VALUES (@OrderID)", htValues)
+        htValues("@CNLineID") = Insert("INSERT INTO [TMS_ConsignmentLine] ([ConsignmentID]) VALUES (@ConsignmentID)", htValues)
+        htValues("@ItemID") = Insert("INSERT INTO [TMS_CNItemLine] ([ConsignmentLineID], [CustomerOrderLineID]) VALUES (@CNLineID, @LineID)", htValues)
+        htValues("@ManifestID") = Insert("INSERT INTO [TMS_Manifest] ([StatusID]) VALUES (0)", htValues)
+        Insert("INSERT INTO [TMS_ManifestLine] ([ManifestID], [CNItemLineID], [ConsignmentID], [OrderPosition]) VALUES (@ManifestID, @ItemID, @ConsignmentID, 1)", htValues)
+
+        ' The client despatches orders once their labels are verified; the handheld verified the manifest's.
+        Insert("INSERT INTO [ClientPreferences] ([FieldName], [DefaultID]) VALUES ('DESPATCH_ORDERS_VERIFICATION', @Yes)", htValues)
+        DBStructure.clsClientPreferences.ResetPref(gtypConnection, "DESPATCH_ORDERS_VERIFICATION")
+        htValues("@VerificationID") = Insert("INSERT INTO [ServerLabelVerification] ([ManifestID], [BulkSlipID], [ShortLabelVerifyFlag]) VALUES (@ManifestID, 0, 0)", htValues)
+        Insert("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [UserID]) VALUES (@Type, @VerificationID, 0, GETDATE(), @UserID)", htValues)
+        DBStructure.clsServerQueue.ProcessQueue(gtypConnection, Nothing, True)
+
+        Dim fnRows As Func(Of String, String()) = Function(sSQL) gtypConnection.dbcConnector.GetDataSet(sSQL).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(o) If(TypeOf o Is String, o, CDec(o))))).ToArray
+        Assert.Equal(New String() {}, fnRows("SELECT [LastError] FROM [ServerQueue]"))
+        Assert.Equal({"6"}, fnRows("SELECT [SOHQty] FROM [WMS_ProdWHBatchBin] UNION SELECT [SOHQty] FROM [WMS_ProdWHBatch] UNION SELECT [SOHQty] FROM [WMS_ProdWH]"))
+        Assert.Equal({"-4"}, fnRows("SELECT [Qty] FROM [WMS_StockTransaction] WHERE [TransactionType] = " & CInt(StockTransType.STOCKDESPATCH)))
+        Assert.Equal({DBStructure.clsCustomerOrderPhysicalStatusVariables.GetStatusID(eCustOrdPhysicalStatus.Despatched, gtypConnection) & " 1"},
+                     fnRows("SELECT [CustomerOrder].[OperationalStatusID], [TMS_Manifest].[LabelsVerifiedFlag] FROM [CustomerOrder], [TMS_Manifest]"))
+    End Sub
+
+    <Fact>
+    Public Sub UnavailableDay_IsFoundByItsDateWhateverItsTime()
+        Insert("INSERT INTO [UnavailableDates] ([DateDayUnavail], [WarehouseID], [TypeID], [Active]) VALUES (@When, 0, 1, 1)", New Hashtable From {{"@When", New Date(2026, 3, 10, 14, 30, 0)}})
+        Assert.Equal({1, 0}, {New Date(2026, 3, 10), New Date(2026, 3, 11)}.Select(Function(dteDay) DBStructure.clsUnavailableDates.Get_UnavailableDateCount(dteDay, e_UnavailableDateType.AllDefinedUnavailableDates, 0, 0, 0, 0, gtypConnection)))
+    End Sub
+
+    <Fact>
+    Public Sub DataWizardSchedule_TakesUpTodaysSlotsWhoseTimeHasCome_NotThoseStillToCome()
+        ' Two data wizard reports scheduled for today's day of the month, one at midnight, one at the day's last second.
+        Dim lTaskIDs As Long() = {"00:00:00", "23:59:59"}.Select(Function(sTime)
+                                                                     Dim lTaskID As Long = Insert("INSERT INTO [TaskSchedule] ([TaskType], [ReferenceID], [Description], [Enabled]) VALUES (38, 0, @Time, 1)", New Hashtable From {{"@Time", sTime}})
+                                                                     Insert("INSERT INTO [TaskScheduleDayTime] ([TaskScheduleID], [SchedDay], [DayOfWeek], [TimeFrom]) VALUES (@TaskID, @Day, 0, @Time)",
+                                                                            New Hashtable From {{"@TaskID", lTaskID}, {"@Day", Today.Day}, {"@Time", sTime}})
+                                                                     Return lTaskID
+                                                                 End Function).ToArray
+        Call New DBStructure.cls_MELNEREX_Schedule(gtypConnection).ProcessMELNEREXSchedule()
+        ' The midnight one is taken up (run, or skipped as hours late); the other is left for later.
+        Assert.Equal({True, False}, lTaskIDs.Select(Function(lTaskID) CLng(gtypConnection.dbcConnector.GetDataSet("SELECT COUNT(*) FROM [TaskSchedule] WHERE [ID] = @ID AND ([DateLastRun] IS NOT NULL OR [DateLastRunSkipped] IS NOT NULL)",
+                                                                                                                   "Table", New Hashtable From {{"@ID", lTaskID}}).Tables(0).Rows(0)(0)) = 1))
+    End Sub
+
+    <Fact>
+    Public Sub DataWizardView_IsCreatedWithAllItsRows_AndChangedAgain()
+        For i As Integer = 1 To 101
+            Insert("INSERT INTO [WMS_BinLocation] ([Code], [WarehouseID]) VALUES (@Code, 1)", New Hashtable From {{"@Code", "B" & i.ToString("000")}})
+        Next
+        Dim typView As New DBStructure.cls_MELNEREX_View With {.Name = "Bins", .Description = "Bins", .Notes = "Every bin", .SQL_Statement = "SELECT TOP 100 PERCENT [Code] FROM [WMS_BinLocation] ORDER BY [Code]"}
+        Assert.True(DBStructure.clsMELNEREX_View.InsertMELNEREX_View(typView, gtypConnection), gchlHandler.GetMessageHistory())
+        Assert.Equal(101, gtypConnection.dbcConnector.GetDataSet("SELECT * FROM [_ivBins]").Tables(0).Rows.Count)
+        typView.SQL_Statement = "SELECT [Code], [WarehouseID] FROM [WMS_BinLocation] WHERE [Code] = 'B007'"
+        Assert.True(DBStructure.clsMELNEREX_View.UpdateMELNEREX_View(typView, gtypConnection), gchlHandler.GetMessageHistory())
+        Assert.Equal({"B007", "1"}, gtypConnection.dbcConnector.GetDataSet("SELECT * FROM [_ivBins]").Tables(0).Rows.Cast(Of DataRow).Single().ItemArray.Select(Function(o) o.ToString))
+    End Sub
+
+    <Fact>
     Public Sub NewJob_TakesItsNumberOnAConnectionOfItsOwn_WhileTheJobsTransactionIsOpen()
         Insert("INSERT INTO [Param] ([Param], [Code], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES ('AUTO_NUMBER', 'COMMON_NUMBER', 4, 1, 'MFG_Job', 'JobNumber', 'J')", Nothing)
         Dim swWatch As Stopwatch = Stopwatch.StartNew()
