@@ -14097,3 +14097,14 @@ UPDATE [CustomerOrder] SET [OperationalStatusID] = ISNULL((SELECT [ID] FROM [Par
     [DespatchDate] = GETDATE(), [LastUserID] = @UserID, [LastUpdated] = GETDATE()
 WHERE [ID] = @CustomerOrderID
 GO
+
+-- A UTC time in a time zone's local time (the reverse of clsTimeZone.GetDateInUTC): its offset in
+-- minutes, plus an hour inside one of its daylight saving periods when the zone uses them.
+CREATE FUNCTION [dbo].[ConvertFromUTCDate] (@Date datetime, @TimeZoneID bigint, @Offset int, @DSTUsedFlag int)
+RETURNS datetime
+AS
+BEGIN
+    RETURN DATEADD(minute, @Offset + CASE WHEN @DSTUsedFlag = 1 AND EXISTS (SELECT 1 FROM [TimeZoneDSTDate] WHERE [TimeZoneID] = @TimeZoneID
+        AND [StartDate] <= DATEADD(minute, @Offset, @Date) AND [EndDate] > DATEADD(minute, @Offset, @Date)) THEN 60 ELSE 0 END, @Date)
+END
+GO

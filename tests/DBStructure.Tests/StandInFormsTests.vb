@@ -545,4 +545,20 @@ Public Class StandInFormsTests
         Assert.Equal("J0001", gtypConnection.dbcConnector.GetDataSet("SELECT [JobNumber] FROM [MFG_Job]").Tables(0).Rows(0)(0).ToString)
     End Sub
 
+    <Fact>
+    Public Sub TripPlanLine_IsKeptInUTC_AndReadBackInItsZonesTime_WithDaylightSaving()
+        ' A zone ten hours ahead of UTC that uses daylight saving from October to April.
+        Dim lZoneID As Long = Insert("INSERT INTO [TimeZone] ([Offset], [DSTUsedFlag]) VALUES (600, 1)", Nothing)
+        Insert("INSERT INTO [TimeZoneDSTDate] ([TimeZoneID], [StartDate], [EndDate]) VALUES (@Zone, @Start, @End)", New Hashtable From {{"@Zone", lZoneID}, {"@Start", #10/4/2026 2:00:00 AM#}, {"@End", #4/4/2027 3:00:00 AM#}})
+        Dim lPlanID As Long = Insert("INSERT INTO [TMS_TripPlan] ([TripPlanNo], [TimeZoneID]) VALUES ('TP1', @Zone)", New Hashtable From {{"@Zone", lZoneID}})
+
+        For Each dteLocal As Date In {#12/15/2026 8:30:00 AM#, #6/15/2027 8:30:00 AM#}
+            Dim typLine As New cls_TMS_TripPlanActLine With {.TripPlanID = lPlanID, .LineTime = dteLocal, .Location = "Depot"}
+            Assert.True(DBStructure.clsTripPlanActLine.SaveTripPlanActLines(New List(Of cls_TMS_TripPlanActLine) From {typLine}, lZoneID, gtypConnection))
+            Dim sLast As String = " WHERE [TMS_TripPlanActLine].[ID] = (SELECT MAX([ID]) FROM [TMS_TripPlanActLine])"
+            Assert.Equal(dteLocal.AddHours(If(dteLocal.Month = 12, -11, -10)), DBStructure.clsTripPlanActLine.GetTMS_TripPlanActLine(sLast, gtypConnection, True).LineTime)
+            Assert.Equal(dteLocal, DBStructure.clsTripPlanActLine.GetTMS_TripPlanActLine(sLast, gtypConnection).LineTime)
+        Next
+    End Sub
+
 End Class
