@@ -13229,6 +13229,10 @@ CREATE PROCEDURE [dbo].[PopulateClientPrefDefaultDesc]
 AS
 UPDATE [ClientPreferences] SET [DefaultCode] = ISNULL((SELECT [Code] FROM [Param] WHERE [Param].[ID] = [ClientPreferences].[DefaultID]), ''),
                                [DefaultDesc] = ISNULL((SELECT [Description] FROM [Param] WHERE [Param].[ID] = [ClientPreferences].[DefaultID]), '')
+-- A field whose value is a number (its CLIENT_PREFERENCES_FIELDS row names no list) holds the number itself.
+UPDATE [ClientPreferences] SET [DefaultCode] = CAST([DefaultID] AS nvarchar(20)), [DefaultDesc] = ''
+WHERE EXISTS (SELECT 1 FROM [Param] AS [F] WHERE [F].[Param] = 'CLIENT_PREFERENCES_FIELDS' AND [F].[Code] = [ClientPreferences].[FieldName]
+              AND [F].[NumField1] = [ClientPreferences].[GroupNameID] AND ISNULL([F].[TextField1], '') = '')
 GO
 
 -- An e-mail log's status from its lines' (EMAILLOGDETAIL_STATUS by EnumEmailLogDetailStatus, the

@@ -334,6 +334,7 @@ Public Class PricingTests
         Dim frmValues As DBStructure.frmClientPrefValuesListing = Open(Of DBStructure.frmClientPrefValuesListing)("mnuclientprefvalues_listing")
         Assert.Contains("SHOW_PRICES_INCLUDING_GST|PRICING|Show price level prices including tax|Yes|Yes", Shown(frmValues, "dgListing"))
         Assert.Contains("SHOW_PRICING_COMMENTS|PRICING|Show the comments of a price|Yes|Yes", Shown(frmValues, "dgListing"))
+        Assert.Contains("MAX_PRICE_LEVEL|PRICE_LEVEL|Maximum number of price levels|10|", Shown(frmValues, "dgListing"))
     End Sub
 
     Private Shared Function YesNoID(ByVal eValue As YesNoType) As Long
