@@ -325,7 +325,7 @@ Public Class SupplierProductPricing
                                                         "PRICING_TABLE",
                                                         ReturnTypes.ID,
                                                         paramdetail.GetNumfield(k + 1),
-                                                        ReturnTypes.ID, False, False), Long)
+                                                        ReturnTypes.NumField1, False, False), Long)
                     'get the type of this enumerated value to add to the list of pricing types.
                     'Based on the type found for this enumeration, add this type to the list.
                     iValueType = CInt(clsParamVar.GetEnum(_typConnection,

@@ -15,7 +15,7 @@ Public Class clsBatchCardStatusVar
 
     End Sub
 
-    Public Shared Function GetValue(eStatus As eBatchCardStatus, typConnection As LANTAVIA.Interfaces.IConnectionVars, Optional eField As LANTAVIA.Enums.ReturnTypes = LANTAVIA.Enums.ReturnTypes.NumField1) As String
+    Public Shared Function GetValue(eStatus As eBatchCardStatus, typConnection As LANTAVIA.Interfaces.IConnectionVars, Optional eField As LANTAVIA.Enums.ReturnTypes = LANTAVIA.Enums.ReturnTypes.ID) As String
         Dim strRet As String = ""
         Try
             ' Loading is retried on each call while the view is still Nothing.

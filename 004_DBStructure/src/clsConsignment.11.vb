@@ -610,9 +610,9 @@ Partial Public Class clsConsignment
             Dim strSQL As String = ""
             Dim dsConsignmentExceptions As DataSet
 
-            Dim lngDupConRefExceptionTypeID As Long = Val(clsParamVar.GetValue(typConnection, "CONSIGNMENT_IMPORT_EXCEPTION_TYPE", ReturnTypes.Code, "DUPLICATE_REFERNCE_EXCEPTION", ReturnTypes.NumField1, False, False))
-            Dim lngDupCustRefExceptionTypeID As Long = Val(clsParamVar.GetValue(typConnection, "CONSIGNMENT_IMPORT_EXCEPTION_TYPE", ReturnTypes.Code, "DUPLICATE_CUSTOMER_REFERENCE_EXCEPTION", ReturnTypes.NumField1, False, False))
-            Dim lngBlankConRefExceptionTypeID As Long = Val(clsParamVar.GetValue(typConnection, "CONSIGNMENT_IMPORT_EXCEPTION_TYPE", ReturnTypes.Code, "BLANK_CONSIGNMENT_REFERENCE", ReturnTypes.NumField1, False, False))
+            Dim lngDupConRefExceptionTypeID As Long = Val(clsParamVar.GetValue(typConnection, "CONSIGNMENT_IMPORT_EXCEPTION_TYPE", ReturnTypes.Code, "DUPLICATE_REFERNCE_EXCEPTION", ReturnTypes.ID, False, False))
+            Dim lngDupCustRefExceptionTypeID As Long = Val(clsParamVar.GetValue(typConnection, "CONSIGNMENT_IMPORT_EXCEPTION_TYPE", ReturnTypes.Code, "DUPLICATE_CUSTOMER_REFERENCE_EXCEPTION", ReturnTypes.ID, False, False))
+            Dim lngBlankConRefExceptionTypeID As Long = Val(clsParamVar.GetValue(typConnection, "CONSIGNMENT_IMPORT_EXCEPTION_TYPE", ReturnTypes.Code, "BLANK_CONSIGNMENT_REFERENCE", ReturnTypes.ID, False, False))
             ' Cleared after the parameter reads and before the query, so the emptiness check below
             ' reflects only the query.
             typConnection.dbcConnector.ClearErrorException()

@@ -333,7 +333,7 @@ Public Class clsCustomerOrderImportException
       Dim strSQL As String = ""
       ' The address exception type ID is read from the parameter table on each call rather than
       ' fixed in code.
-      Dim GetValue = CLng(Val(clsParamVar.GetValue(typConnection, "CUSTOMER_ORDER_IMPORT_EXCEPTION_TYPE", ReturnTypes.ID, "RECEIVER_ADDRESS_EXCEPTION", ReturnTypes.NumField1, False, False)))
+      Dim GetValue = CLng(Val(clsParamVar.GetValue(typConnection, "CUSTOMER_ORDER_IMPORT_EXCEPTION_TYPE", ReturnTypes.ID, "RECEIVER_ADDRESS_EXCEPTION", ReturnTypes.ID, False, False)))
       strSQL = "SELECT TOP 1 ID FROM CustomerOrderImportExceptions "
       strSQL &= " WHERE CustomerOrderID = " & lCustomerOrderID
       strSQL &= " AND CustomerOrderImportExceptionTypeID = " & GetValue

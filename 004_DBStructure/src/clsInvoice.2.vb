@@ -127,7 +127,7 @@ Partial Public Class clsInvoice
                         If oDefaultValues Is Nothing Then
                             oDefaultValues = New clsDefaultValueVar(typConnection, "SERVICE_CHARGES")
 
-                            If CLng(Val(oDefaultValues.GetValue("CALCULATE_FUEL_LEVY", EnumReturnValue.eValue))) = CDbl(clsYesNoVar.GetValue(typConnection, YesNoType.eYes, ReturnTypes.NumField1)) Then
+                            If CLng(Val(oDefaultValues.GetValue("CALCULATE_FUEL_LEVY", EnumReturnValue.eValue))) = CDbl(clsYesNoVar.GetValue(typConnection, YesNoType.eYes, ReturnTypes.ID)) Then
                                 bFuelLevy = True
 
                                 _lFuelLevyTypeID = CLng((Val((oDefaultValues.GetValue("FUEL_LEVY_CHARGE", EnumReturnValue.eValue)))))

@@ -397,7 +397,7 @@ Public Class clsJournalDetail
 			' The operating currency and its code are read once and embedded as literals in the
 			' query.
 			Dim lCompanyCurrencyID As Long = clsCompanyInfo.GetCompanyInfo(typConnection).OperCurrencyID
-			Dim sCurrencyCode As String = clsParamVar.GetValue(typConnection, "CURRENCY_TYPE", ReturnTypes.Code, lCompanyCurrencyID, ReturnTypes.Code, False, False)
+			Dim sCurrencyCode As String = clsParamVar.GetValue(typConnection, "CURRENCY_TYPE", ReturnTypes.ID, lCompanyCurrencyID, ReturnTypes.Code, False, False)
 
 			sSQL = " SELECT " & vbNewLine
 			sSQL &= " JD.* " & vbNewLine

@@ -40,7 +40,7 @@ Public Class clsMELNEREX_Common
         SavingCopyOfStandard = False
 
         Try
-            Dim lFormsType As Long = clsParamVar.GetValue(_typConnection, "LANTAVIA_FORMS_TYPE", LANTAVIA.Enums.ReturnTypes.ID, LANTAVIA.Enums.enumLANTAVIAFormsType.Standard, LANTAVIA.Enums.ReturnTypes.Code)
+            Dim lFormsType As Long = clsParamVar.GetValue(_typConnection, "LANTAVIA_FORMS_TYPE", LANTAVIA.Enums.ReturnTypes.NumField1, LANTAVIA.Enums.enumLANTAVIAFormsType.Standard, LANTAVIA.Enums.ReturnTypes.ID)
 
             ' ID > 0 leaves out unsaved builders, which carry ID 0.
             If typBuilder._Orig_TypeID = lFormsType And typBuilder.ID > 0 Then

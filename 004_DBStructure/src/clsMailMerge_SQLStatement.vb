@@ -200,7 +200,7 @@ Public Class clsMailMerge_SQLStatement
             stbSQLStatement.Replace("%DebtorID%", CStr(lDebtorID))
 
             ' Val turns a non-numeric TELEPHONE_TYPE value into 0, so %FaxTypeID% becomes "0".
-            stbSQLStatement.Replace("%FaxTypeID%", Val(clsParamVar.GetValue(typConnection, "TELEPHONE_TYPE", ReturnTypes.NumField1, YesNoType.No, ReturnTypes.NumField1, False, False)))
+            stbSQLStatement.Replace("%FaxTypeID%", Val(clsParamVar.GetValue(typConnection, "TELEPHONE_TYPE", ReturnTypes.NumField1, YesNoType.No, ReturnTypes.ID, False, False)))
 
             ' Only the debtor path fills the default phone and fax numbers. The consignment
             ' path leaves these placeholders as they are.
@@ -251,7 +251,7 @@ Public Class clsMailMerge_SQLStatement
             stbSQLStatement.Replace("%ConsignmentID%", CStr(lConsignmentID))
 
             ' Val turns a non-numeric TELEPHONE_TYPE value into 0.
-            stbSQLStatement.Replace("%FaxTypeID%", Val(clsParamVar.GetValue(typConnection, "TELEPHONE_TYPE", ReturnTypes.NumField1, YesNoType.No, ReturnTypes.NumField1, False, False)))
+            stbSQLStatement.Replace("%FaxTypeID%", Val(clsParamVar.GetValue(typConnection, "TELEPHONE_TYPE", ReturnTypes.NumField1, YesNoType.No, ReturnTypes.ID, False, False)))
 
             'Add language field 
             stbSQLStatement.Replace("%LangID%", typConnection.chlHandler.Language.CurrentLanguageID)

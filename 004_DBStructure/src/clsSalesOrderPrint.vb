@@ -593,7 +593,7 @@ Public Class clsSalesOrderPrint
             End If
             _sRoundingChargeDesc = _typConnection.prmParameters.GetParamID("SALES_EXTRA_CHARGES", SearchParam_Types.Parm_Code, lRoundingAcc, SearchParam_SortByTypes.Parm_Description)
 
-            _bSO_VehicleOn = (Val(_typDefaultValueVar_SO.GetValue("SO_VEHICLE", EnumReturnValue.Value)) = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.NumField1))
+            _bSO_VehicleOn = (Val(_typDefaultValueVar_SO.GetValue("SO_VEHICLE", EnumReturnValue.Value)) = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.ID))
             If _typDefaultValueVar_SO.GetValue_DefaultValue("PRINT_AGING_ON_INVOICE") = clsYesNoVar.Yes(typConnection) Then
                 ' Ageings are read for the current period, given as year and month in six digits.
                 _dtsAgeings = clsDebtorTransaction.GetAgeings(typInvoice.CustID, Now().ToString("yyyyMM"), False, _typConnection)
@@ -671,7 +671,7 @@ Public Class clsSalesOrderPrint
             Dim PrintPreview As New Print_Preview.PrintPreview(False)
             ' if instructed to always print then check if there is a default printer
             ' if valid then print to that printer without displaying dialogs to user
-            If _typDefaultValueVar_INV.GetValue_DefaultValue("INVOICE_FORCE_PRINT") = clsYesNoVar.GetValue(_typConnection, YesNoType.Yes, ReturnTypes.NumField1) Then
+            If _typDefaultValueVar_INV.GetValue_DefaultValue("INVOICE_FORCE_PRINT") = clsYesNoVar.GetValue(_typConnection, YesNoType.Yes, ReturnTypes.ID) Then
                 ' Cancelling this dialog leaves the function with its default return value,
                 ' Nothing, not an empty array.
                 If PrintPreview.ShowPrintDialog(pstPrinterSettings) <> System.Windows.Forms.DialogResult.OK Then
@@ -776,7 +776,7 @@ Public Class clsSalesOrderPrint
                 End If
 
                 'Bool for whether or not to force print preview.  IF this value is set to no and you call printpreview you get a print dialog!
-                Dim bForcePrintPreview As Boolean = _typDefaultValueVar_POS.GetValue_DefaultValue("USE_PRINT_PREVIEW") = clsYesNoVar.GetValue(_typConnection, YesNoType.Yes, ReturnTypes.NumField1)
+                Dim bForcePrintPreview As Boolean = _typDefaultValueVar_POS.GetValue_DefaultValue("USE_PRINT_PREVIEW") = clsYesNoVar.GetValue(_typConnection, YesNoType.Yes, ReturnTypes.ID)
 
                 ' And binds tighter than Or, so this reads (bPreview And no printer settings) Or
                 ' forced preview. When printer settings are given and preview is not forced, this
@@ -834,7 +834,7 @@ Public Class clsSalesOrderPrint
             Dim sourceArray()() As String
             ReDim sourceArray(-1)
 
-            If _typDefaultValueVar_SO.GetValue_DefaultValue("MULTIPLE_SO_INVOICE") = clsYesNoVar.GetValue(_typConnection, YesNoType.Yes, ReturnTypes.NumField1) Then
+            If _typDefaultValueVar_SO.GetValue_DefaultValue("MULTIPLE_SO_INVOICE") = clsYesNoVar.GetValue(_typConnection, YesNoType.Yes, ReturnTypes.ID) Then
                 'Get the Copies to be printed for each invoice
                 Dim dtsInvCopies As DataSet = _typConnection.prmParameters.GetParamDataset("SO_INVOICE_COPIES", True, True)
                 If _typConnection.dbcConnector.DatasetIsEmpty(dtsInvCopies) = -1 Then
@@ -1320,7 +1320,7 @@ Public Class clsSalesOrderPrint
             ' same lines. This runs again on every page, but filtering an already filtered array
             ' changes nothing. Line numbers then come from the running count instead of
             ' TextField4.
-            If CLng(Val(_typDefaultValueVar_SO.GetValue("PRINT_ZERO_QTY_LINES", EnumReturnValue.Value))) = clsYesNoVar.GetValue(_typConnection, YesNoType.No, ReturnTypes.NumField1) Then
+            If CLng(Val(_typDefaultValueVar_SO.GetValue("PRINT_ZERO_QTY_LINES", EnumReturnValue.Value))) = clsYesNoVar.GetValue(_typConnection, YesNoType.No, ReturnTypes.ID) Then
                 bNoZeroLines = False
                 _typInvoice.InvoiceLines = (From value As cls_FMS_InvoiceLines In _typInvoice.InvoiceLines Where value.NumField4 <> 0).ToArray
                 _typSalesOrder.SalesOrderLines = (From value As cls_SalesOrderLine In _typSalesOrder.SalesOrderLines Where value.QtyShipped <> 0).ToArray

@@ -404,7 +404,7 @@ Partial Public Class clsTMSPOD
                 ' The location and filename format are read once and cached for the process. An
                 ' empty location causes a fresh lookup on the next call.
                 If _sPODPrintLocation = "" Then
-                    Dim typParam = clsParamVar.GetClass(typConnection, "POD_IMAGE_LOCATION", ReturnTypes.TextField1, "PDA_POD")
+                    Dim typParam = clsParamVar.GetClass(typConnection, "POD_IMAGE_LOCATION", ReturnTypes.Code, "PDA_POD")
                     _sPODPrintLocation = typParam.TextField1
                     If _sPODPrintLocation <> "" Then
                         ' A trailing backslash is added so the filename can be appended directly.

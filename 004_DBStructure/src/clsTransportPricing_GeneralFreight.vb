@@ -226,7 +226,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
 
 				' The flag is reset before the dimension check, so it reflects this run only.
 				typCalcClsConsignment.DimensionsExceededFlag = YesNoType.No
-				Dim exceedsDimension As Long = CLng(clsParamVar.GetNumericValue(_typConnection, "CONSIGNMENT_IMPORT_EXCEPTION_TYPE", ReturnTypes.Code, "EXCEED_MAX_DIMENSIONS_EXCEPTION", ReturnTypes.Description, False, False))
+				Dim exceedsDimension As Long = CLng(clsParamVar.GetNumericValue(_typConnection, "CONSIGNMENT_IMPORT_EXCEPTION_TYPE", ReturnTypes.Code, "EXCEED_MAX_DIMENSIONS_EXCEPTION", ReturnTypes.ID, False, False))
 				For Each ch As cls_TMS_CNImportExceptions In typConsignment.ConsignmentExceptions
 					If ch.ConsignmentImportExceptionTypeID = exceedsDimension Then
 						' Removing an item breaks the For Each enumerator, so the loop must
