@@ -393,7 +393,7 @@ Public Class clsAddSubtotalsToDataView
     ''' <remarks></remarks>
     Public Shared Sub ColourSubTotalRows(ByVal dgListing As XtraDBGrid, ByVal sColourParamCode As String, ByVal eRowName As LANTAVIA.Enums.enumRowName, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars)
         Try
-            Dim sColour As String = clsParamVar.GetValue(typConnection, "LANTAVIA_SYSTEM_COLOUR", LANTAVIA.Enums.ReturnTypes.Code, sColourParamCode, LANTAVIA.Enums.ReturnTypes.ID, False, False)
+            Dim sColour As String = clsParamVar.GetValue(typConnection, "LANTAVIA_SYSTEM_COLOUR", LANTAVIA.Enums.ReturnTypes.Code, sColourParamCode, LANTAVIA.Enums.ReturnTypes.TextField1, False, False)
 
             dgListing.ColourRows = True
             dgListing.ColourField = "ColourCode"

@@ -271,7 +271,7 @@ Public Class clsCustomerOrderExtraCharges
             ' CUSTOMER_ORDER_FREIGHT_COST as a text literal. All other rows get ''. The colour is
             ' read once, when the SQL is built.
             sSQL += ", CASE WHEN ISNULL(SERVICECODETYPE.Numfield1,0) = " & 3 & " THEN " & vbNewLine
-            sSQL += "      " & typConnection.dbcConnector.Str2SQL(clsParamVar.GetValue(typConnection, "LANTAVIA_SYSTEM_COLOUR", ReturnTypes.Code, "CUSTOMER_ORDER_FREIGHT_COST", ReturnTypes.NumField1, False, False)) & vbNewLine
+            sSQL += "      " & typConnection.dbcConnector.Str2SQL(clsParamVar.GetValue(typConnection, "LANTAVIA_SYSTEM_COLOUR", ReturnTypes.Code, "CUSTOMER_ORDER_FREIGHT_COST", ReturnTypes.TextField1, False, False)) & vbNewLine
             sSQL += "ELSE " & vbNewLine
             sSQL += "      ''" & vbNewLine
             sSQL += " END AS RowBackColour "

@@ -524,7 +524,7 @@ Public Class clsEmailLog
 
                 Case Else
                     'Generic email
-                    If clsParamVar.GetFlag(_typConnection, "EXPORT_MAILING_TYPE", LANTAVIA.Enums.ReturnTypes.NumField1, typEmailLogLine._HeaderEmailAndExportType, LANTAVIA.Enums.ReturnTypes.FlagField1) Then
+                    If clsParamVar.GetFlag(_typConnection, "EXPORT_MAILING_TYPE", LANTAVIA.Enums.ReturnTypes.NumField1, typEmailLogLine._HeaderEmailAndExportType, LANTAVIA.Enums.ReturnTypes.FlagField5) Then
                         ' Run types with no case of their own end up here, for example
                         ' ManifestWithConsignments, ManifestWithoutConsignments, ManifestSPA,
                         ' ConsignmentQuote and PurchaseCredit. They go to the generic sender only
@@ -801,7 +801,7 @@ Public Class clsEmailLog
 
                     Case Else
                         'generic email, directly go to attachment
-                        If clsParamVar.GetFlag(_typConnection, "EXPORT_MAILING_TYPE", LANTAVIA.Enums.ReturnTypes.NumField1, typEmailLogLines._HeaderEmailAndExportType, LANTAVIA.Enums.ReturnTypes.FlagField1) Then
+                        If clsParamVar.GetFlag(_typConnection, "EXPORT_MAILING_TYPE", LANTAVIA.Enums.ReturnTypes.NumField1, typEmailLogLines._HeaderEmailAndExportType, LANTAVIA.Enums.ReturnTypes.FlagField5) Then
                             Using clsEmail_GenericAttachment As New clsEmail_Generic
                                 lstAttachments = clsEmail_GenericAttachment.GetMailAttachments(typEmailLogLines, _typConnection, sOutputFolder)
                             End Using

@@ -144,10 +144,10 @@ HereExit:
             Dim toolID As Long
             Dim LANTAVIAFormsReportItem As enumLANTAVIAFormsReportItem
             Dim setCriteria As String = ""
-            If clsParamVar.GetFlag(typConnection, "EXPORT_MAILING_TYPE", ReturnTypes.NumField1, typEmailLogLines._HeaderEmailAndExportType, ReturnTypes.FlagField1, False) = True Then
-                toolID = Convert.ToInt64(clsParamVar.GetNumericValue(typConnection, "EXPORT_MAILING_TYPE", ReturnTypes.NumField1, typEmailLogLines._HeaderEmailAndExportType, ReturnTypes.ID, False, False))
+            If clsParamVar.GetFlag(typConnection, "EXPORT_MAILING_TYPE", ReturnTypes.NumField1, typEmailLogLines._HeaderEmailAndExportType, ReturnTypes.FlagField5, False) = True Then
+                toolID = Convert.ToInt64(clsParamVar.GetNumericValue(typConnection, "EXPORT_MAILING_TYPE", ReturnTypes.NumField1, typEmailLogLines._HeaderEmailAndExportType, ReturnTypes.NumField8, False, False))
                 LANTAVIAFormsReportItem = clsParamVar.GetEnum(typConnection, "LANTAVIA_FORMS_REPORT_ITEM", toolID, ReturnTypes.NumField1, False)
-                setCriteria = clsParamVar.GetValue(typConnection, "EXPORT_MAILING_TYPE", ReturnTypes.NumField1, typEmailLogLines._HeaderEmailAndExportType, ReturnTypes.NumField1, False, False)
+                setCriteria = clsParamVar.GetValue(typConnection, "EXPORT_MAILING_TYPE", ReturnTypes.NumField1, typEmailLogLines._HeaderEmailAndExportType, ReturnTypes.TextField3, False, False)
             End If
 
 

@@ -260,7 +260,7 @@ Partial Public Class clsInvoice
             ' that is 0, it falls back to the PRICING_CODE parameter with reference FUEL. Once
             ' non-zero it is cached.
             If _lFuelLevyPricingCodeID = 0 Then
-                _lFuelLevyPricingCodeID = Val(clsParamVar.GetValue(typConnection, "SERVICE_CODE", ReturnTypes.ID, _lFuelLevyTypeID, ReturnTypes.ID).ToString)
+                _lFuelLevyPricingCodeID = Val(clsParamVar.GetValue(typConnection, "SERVICE_CODE", ReturnTypes.ID, _lFuelLevyTypeID, ReturnTypes.NumField5).ToString)
             End If
             If _lFuelLevyPricingCodeID = 0 Then
                 _lFuelLevyPricingCodeID = Val(typConnection.prmParameters.GetParamID("PRICING_CODE", SearchParam_Types.ExactMatch, "FUEL", SearchParam_SortByTypes.ReferenceNo))

@@ -204,7 +204,7 @@ Public Class clsPrintManifest
                     End If
 
                     lFreightTypeID = _typConsignment.FreightTypeID
-                    _sFreightType = clsParamVar.GetValue(typConnection, "FREIGHT_TYPE", ReturnTypes.ID, lFreightTypeID, ReturnTypes.ID, False, False)
+                    _sFreightType = clsParamVar.GetValue(typConnection, "FREIGHT_TYPE", ReturnTypes.ID, lFreightTypeID, ReturnTypes.Description, False, False)
 
                 Catch ex As Exception
                 End Try

@@ -805,7 +805,7 @@ Public Class clsPrintPurchaseRequest : Implements IDisposable
                     ' TextField1 of the TAX parameter holds a percentage. Example: "10" gives
                     ' 0.1, so a unit cost of 25.00 gives tax 2.50 and 27.50 including tax.
                     ' Non-numeric text gives 0.
-                    decTaxRate = Val(clsParamVar.GetValue(typConnection, "TAX", ReturnTypes.TextField1, lTaxID, ReturnTypes.ID, False, False).ToString) / 100
+                    decTaxRate = Val(clsParamVar.GetValue(typConnection, "TAX", ReturnTypes.ID, lTaxID, ReturnTypes.NumField1, False, False).ToString) / 100
 
                     'GenLedger - Tax - Get Line Tax from Tax table
                     decUnitCost = CDec(.Item("UnitCost"))

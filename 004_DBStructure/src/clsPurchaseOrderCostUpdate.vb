@@ -222,7 +222,7 @@ Public Class clsPurchaseOrderCostUpdate
                         typPurchaseOrderExtraCharges.ChargeTaxID = CLng(clsParamVar.GetNumericValue(typConnection, "PURCHASE_CHARGE", ReturnTypes.Description, CStr(lExtraChargeID), ReturnTypes.ID, False))
                         typPurchaseOrderExtraCharges.LocalChargeTotal = CDbl(decExtraChargeDict(key)(lExtraChargeID))
                         typPurchaseOrderExtraCharges.ChargeTotal = CDbl(gcmlFunction.RoundNumber(CDec(typPurchaseOrderExtraCharges.LocalChargeTotal) / decAvgPricePerUnit))
-                        decTaxRate = CDec(clsParamVar.GetNumericValue(typConnection, "TAX", ReturnTypes.Description, CStr(typPurchaseOrderExtraCharges.ChargeTaxID), ReturnTypes.Description, False))
+                        decTaxRate = CDec(clsParamVar.GetNumericValue(typConnection, "TAX", ReturnTypes.Description, CStr(typPurchaseOrderExtraCharges.ChargeTaxID), ReturnTypes.NumField1, False))
 
                         ' The rate is held as a percentage, so 15 becomes 0.15. Tax is worked on
                         ' the overseas amount, and a zero rate leaves Tax at its default.

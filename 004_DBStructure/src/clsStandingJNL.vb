@@ -70,7 +70,7 @@ Public Class clsStandingJNL
         Try
             Dim sSQLStr As String = ""
             Dim lCompanyOperCurrencyID As Long = clsCompanyInfo.GetCompanyInfo(typConnection).OperCurrencyID
-            Dim sDefaultCurrency As String = clsParamVar.GetValue(typConnection, "CURRENCY_TYPE", ReturnTypes.ID, lCompanyOperCurrencyID, ReturnTypes.NumField1, False, False)
+            Dim sDefaultCurrency As String = clsParamVar.GetValue(typConnection, "CURRENCY_TYPE", ReturnTypes.ID, lCompanyOperCurrencyID, ReturnTypes.Code, False, False)
 
             sSQLStr = " SELECT " & vbNewLine
             sSQLStr &= " JD.* " & vbNewLine

@@ -66,7 +66,7 @@ Partial Public Class clsTMS_Manifest
                     Dim strstatus As String = ""
                     Dim strUpdatedBy As String = ""
 
-                    strstatus = clsParamVar.GetValue(typConnection, "MANIFEST_STATUS", ReturnTypes.ID, typManifest.StatusID, ReturnTypes.NumField1, False, False)
+                    strstatus = clsParamVar.GetValue(typConnection, "MANIFEST_STATUS", ReturnTypes.ID, typManifest.StatusID, ReturnTypes.Description, False, False)
                     strUpdatedBy = clsUser.GetUserUName(rowManifestQueue("UserID"), typConnection)
                     'fail: cannot scan into a manifest that is not in transit. 
                     typConnection.chlHandler.Err_Handler(MethodInfo.GetCurrentMethod.Name, typConnection.chlHandler.GetMLMessage("clsTMS_Manifest_6", New String() {typManifest.ManifestNumber, strstatus, strUpdatedBy}), MsgBoxStyle.Critical)

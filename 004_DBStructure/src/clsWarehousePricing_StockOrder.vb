@@ -77,7 +77,7 @@ Public Class clsWarehousePricing_StockOrder
             If typStockOrder Is Nothing Then Exit Function
 
             ' Both sides are compared numerically with Val, so a non-numeric setting reads as 0.
-            If Val(_typPricingDefaults.GetValue("DISABLE_DOCUMENT_PRICING", EnumReturnValue.eValue)) = Val(clsYesNoVar.GetValue(_typConnection, YesNoType.eYes, ReturnTypes.Code)) Then
+            If Val(_typPricingDefaults.GetValue("DISABLE_DOCUMENT_PRICING", EnumReturnValue.eValue)) = Val(clsYesNoVar.GetValue(_typConnection, YesNoType.eYes, ReturnTypes.ID)) Then
                 Calculate = True
                 Exit Function
             End If
@@ -208,7 +208,7 @@ Public Class clsWarehousePricing_StockOrder
 
                     ' Param 9 of the service code holds a pricing code ID. When it is set, that
                     ' code prices the line instead of the document's pricing code.
-                    lServiceType = Val(clsParamVar.GetValue(_typConnection, "SERVICE_CODE", ReturnTypes.Code, typStockOrderLine.ServiceID, ReturnTypes.ID, False, False))
+                    lServiceType = Val(clsParamVar.GetValue(_typConnection, "SERVICE_CODE", ReturnTypes.ID, typStockOrderLine.ServiceID, ReturnTypes.NumField5, False, False))
 
                     If lServiceType > 0 Then
                         Dim typServicePricing As clsNewPricingCodeVariables = clsPricingCode.GetPricingCodeVars(lServiceType, _typConnection.chlHandler, _typConnection.prmParameters, False)
@@ -337,7 +337,7 @@ NextLine:
 
                 Dim typPricingFound As clsNewPricingCodeVariables
 
-                Dim lServiceType As Long = Val(clsParamVar.GetValue(_typConnection, "SERVICE_CODE", ReturnTypes.Code, typStockOrderEC.ChargeID, ReturnTypes.ID, False, False))
+                Dim lServiceType As Long = Val(clsParamVar.GetValue(_typConnection, "SERVICE_CODE", ReturnTypes.ID, typStockOrderEC.ChargeID, ReturnTypes.NumField5, False, False))
 
                 If lServiceType > 0 Then
                     typPricingFound = clsPricingCode.GetPricingCodeVars(lServiceType, _typConnection.chlHandler, _typConnection.prmParameters, False)
@@ -511,7 +511,7 @@ NextEC:
         Try
             Dim bExists As Boolean = False
 
-            If clsParamVar.GetFlag(_typConnection, "SERVICE_CODE", ReturnTypes.Code, lServiceCodeID, ReturnTypes.FlagField1, False) = False Then
+            If clsParamVar.GetFlag(_typConnection, "SERVICE_CODE", ReturnTypes.ID, lServiceCodeID, ReturnTypes.FlagField1, False) = False Then
                 'A normal charge so not added to the receipt charges.
                 Exit Function
             End If
@@ -526,8 +526,8 @@ NextEC:
                 If bExists = False Then
                     Dim typNewEC As New cls_StockOrderExtraCharges
                     typNewEC.ChargeID = lServiceCodeID
-                    typNewEC._ChargeCode = clsParamVar.GetValue(_typConnection, "SERVICE_CODE", ReturnTypes.Code, lServiceCodeID, ReturnTypes.Code, False, False)
-                    typNewEC._ChargeDesc = clsParamVar.GetValue(_typConnection, "SERVICE_CODE", ReturnTypes.Code, lServiceCodeID, ReturnTypes.Description, False, False)
+                    typNewEC._ChargeCode = clsParamVar.GetValue(_typConnection, "SERVICE_CODE", ReturnTypes.ID, lServiceCodeID, ReturnTypes.Code, False, False)
+                    typNewEC._ChargeDesc = clsParamVar.GetValue(_typConnection, "SERVICE_CODE", ReturnTypes.ID, lServiceCodeID, ReturnTypes.Description, False, False)
                     typNewEC.ChargeQuantity = 1
                     typNewEC.AutoPopulated = YesNoType.eYes
                     typNewEC.AutoPopulatedByContext = CInt(eContext)
@@ -575,7 +575,7 @@ NextEC:
             'Take into account all the extra charges already added to the document
             For Each ECAdded As cls_StockOrderExtraCharges In typExtraCharges
                 ' This also stores the flag on every charge as a side effect.
-                ECAdded._ApplyFuelLevy = clsParamVar.GetFlag(_typConnection, "SERVICE_CODE", ReturnTypes.Code, ECAdded.ChargeID, ReturnTypes.FlagField1, False)
+                ECAdded._ApplyFuelLevy = clsParamVar.GetFlag(_typConnection, "SERVICE_CODE", ReturnTypes.ID, ECAdded.ChargeID, ReturnTypes.FlagField3, False)
                 If ECAdded._ApplyFuelLevy Then
                     decExtraChargesSubTotal += ECAdded.ChargeTotal
                 End If
@@ -597,7 +597,7 @@ NextEC:
 
                 Dim typStockOrderEC As New cls_StockOrderExtraCharges
 
-                Dim typFuelLevyCharge As cls_Param = clsParamVar.GetClass(_typConnection, "SERVICE_CODE", ReturnTypes.Code, _lFuelLevyChargeID, False)
+                Dim typFuelLevyCharge As cls_Param = clsParamVar.GetClass(_typConnection, "SERVICE_CODE", ReturnTypes.ID, _lFuelLevyChargeID, False)
 
                 typStockOrderEC.ChargeID = _lFuelLevyChargeID
                 ' Worked example: a base of 200 at 5 gives 10. ChargeRate holds the unrounded

@@ -106,17 +106,17 @@ Public Class clsXtraGridToReport
 
         ' The stored default is passed as a parameter ID and resolved against the FONT parameters
         ' to get the name.
-        GridTitleFontName = clsParamVar.GetValue(typConnection, "FONT", LANTAVIA.Enums.ReturnTypes.ID, clsDefaultValueVar.GetValue_DefaultValue("GRID_TITLE_FONTNAME"), LANTAVIA.Enums.ReturnTypes.ID, False, False)
+        GridTitleFontName = clsParamVar.GetValue(typConnection, "FONT", LANTAVIA.Enums.ReturnTypes.ID, clsDefaultValueVar.GetValue_DefaultValue("GRID_TITLE_FONTNAME"), LANTAVIA.Enums.ReturnTypes.Code, False, False)
         GridTitleFontSize = clsDefaultValueVar.GetValue_DefaultValue("GRID_TITLE_FONTSIZE")
-        GridTitleFontStyle = clsParamVar.GetValue(typConnection, "FONT_STYLE", LANTAVIA.Enums.ReturnTypes.ID, clsDefaultValueVar.GetValue_DefaultValue("GRID_TITLE_FONTSTYLE"), LANTAVIA.Enums.ReturnTypes.ID, False, False)
+        GridTitleFontStyle = clsParamVar.GetValue(typConnection, "FONT_STYLE", LANTAVIA.Enums.ReturnTypes.ID, clsDefaultValueVar.GetValue_DefaultValue("GRID_TITLE_FONTSTYLE"), LANTAVIA.Enums.ReturnTypes.Code, False, False)
 
-        TableHeaderFontName = clsParamVar.GetValue(typConnection, "FONT", LANTAVIA.Enums.ReturnTypes.ID, clsDefaultValueVar.GetValue_DefaultValue("TABLE_HEADER_FONTNAME"), LANTAVIA.Enums.ReturnTypes.ID, False, False)
+        TableHeaderFontName = clsParamVar.GetValue(typConnection, "FONT", LANTAVIA.Enums.ReturnTypes.ID, clsDefaultValueVar.GetValue_DefaultValue("TABLE_HEADER_FONTNAME"), LANTAVIA.Enums.ReturnTypes.Code, False, False)
         TableHeaderFontSize = clsDefaultValueVar.GetValue_DefaultValue("TABLE_HEADER_FONTSIZE")
-        TableHeaderFontStyle = clsParamVar.GetValue(typConnection, "FONT_STYLE", LANTAVIA.Enums.ReturnTypes.ID, clsDefaultValueVar.GetValue_DefaultValue("TABLE_HEADER_FONTSTYLE"), LANTAVIA.Enums.ReturnTypes.ID, False, False)
+        TableHeaderFontStyle = clsParamVar.GetValue(typConnection, "FONT_STYLE", LANTAVIA.Enums.ReturnTypes.ID, clsDefaultValueVar.GetValue_DefaultValue("TABLE_HEADER_FONTSTYLE"), LANTAVIA.Enums.ReturnTypes.Code, False, False)
 
-        ContentFontName = clsParamVar.GetValue(typConnection, "FONT", LANTAVIA.Enums.ReturnTypes.ID, clsDefaultValueVar.GetValue_DefaultValue("CONTENT_FONTNAME"), LANTAVIA.Enums.ReturnTypes.ID, False, False)
+        ContentFontName = clsParamVar.GetValue(typConnection, "FONT", LANTAVIA.Enums.ReturnTypes.ID, clsDefaultValueVar.GetValue_DefaultValue("CONTENT_FONTNAME"), LANTAVIA.Enums.ReturnTypes.Code, False, False)
         ContentFontSize = clsDefaultValueVar.GetValue_DefaultValue("CONTENT_FONTSIZE")
-        ContentFontStyle = clsParamVar.GetValue(typConnection, "FONT_STYLE", LANTAVIA.Enums.ReturnTypes.ID, clsDefaultValueVar.GetValue_DefaultValue("CONTENT_FONTSTYLE"), LANTAVIA.Enums.ReturnTypes.ID, False, False)
+        ContentFontStyle = clsParamVar.GetValue(typConnection, "FONT_STYLE", LANTAVIA.Enums.ReturnTypes.ID, clsDefaultValueVar.GetValue_DefaultValue("CONTENT_FONTSTYLE"), LANTAVIA.Enums.ReturnTypes.Code, False, False)
 
         ' A size of zero means no stored default was found, so a fixed size is used instead.
         If GridTitleFontSize = 0 Then GridTitleFontSize = 14
