@@ -46,7 +46,7 @@ Public Class clsGS1Barcode
                 dataType = Val(clsParamVar.GetValue(typConnection, "GS1_PREFIX", LANTAVIA.Enums.ReturnTypes.NumField4, lGS1Prefix, LANTAVIA.Enums.ReturnTypes.NumField2, False, False))
                 length = clsParamVar.GetValue(typConnection, "GS1_PREFIX", LANTAVIA.Enums.ReturnTypes.NumField4, lGS1Prefix, LANTAVIA.Enums.ReturnTypes.NumField3, False, False)
                 hasDecimalSeparator = Val(clsParamVar.GetValue(typConnection, "GS1_PREFIX", LANTAVIA.Enums.ReturnTypes.NumField4, lGS1Prefix, LANTAVIA.Enums.ReturnTypes.NumField6, False, False))
-                Select Case clsParamVar.GetEnum(typConnection, "DATA_TYPE", dataType, LANTAVIA.Enums.ReturnTypes.NumField2, False)
+                Select Case clsParamVar.GetEnum(typConnection, "DATA_TYPE", dataType, LANTAVIA.Enums.ReturnTypes.NumField1, False)
                     Case enumDataType.Date
                         ' A configured length of 6 means yyMMdd; any other length is read as
                         ' yyyyMMdd. Text that does not parse as a date throws, the handler reports
@@ -85,7 +85,7 @@ Public Class clsGS1Barcode
                 ' sValue and dtmBarcode carry over between passes. Each prefix's LANTAVIA field must
                 ' therefore match its data type, or a value from an earlier prefix is stored.
                 lantaviaField = Val(clsParamVar.GetValue(typConnection, "GS1_PREFIX", LANTAVIA.Enums.ReturnTypes.NumField4, lGS1Prefix, LANTAVIA.Enums.ReturnTypes.NumField5, False, False))
-                Select Case clsParamVar.GetEnum(typConnection, "LANTAVIA_FIELD", lantaviaField, LANTAVIA.Enums.ReturnTypes.NumField2, False)
+                Select Case clsParamVar.GetEnum(typConnection, "LANTAVIA_FIELD", lantaviaField, LANTAVIA.Enums.ReturnTypes.NumField1, False)
                     Case eLANTAVIAField.ProductCode
                         typGS1Barcode.ProductCode = sValue
                         typGS1Barcode.HasProductCode = True

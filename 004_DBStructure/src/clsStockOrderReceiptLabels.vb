@@ -429,7 +429,7 @@ Public Class clsStockOrderReceiptLabels
             If typProductTraceabilityRule.UseByDateEnterable Then
                 If typLabelDetails.UseByDate.Year > 1 Then
                     lCode = clsParamVar.GetID(typConnection, "LANTAVIA_FIELD", 3, ReturnTypes.NumField1, False)
-                    strPrefix = clsParamVar.GetValue(typConnection, "GS1_PREFIX", ReturnTypes.FlagField1, lCode, ReturnTypes.NumField1, False, False)
+                    strPrefix = clsParamVar.GetValue(typConnection, "GS1_PREFIX", ReturnTypes.NumField5, lCode, ReturnTypes.Code, False, False)
                     If strPrefix <> "" Then
                         ' yyMMdd gives six digits, for example 5 March 2025 becomes 250305.
                         sBatch &= strPrefix & typLabelDetails.UseByDate.ToString("yyMMdd")
@@ -439,7 +439,7 @@ Public Class clsStockOrderReceiptLabels
             If typProductTraceabilityRule.ManufactureDateEnterable Then
                 If typLabelDetails.MfgDate.Year > 1 Then
                     lCode = clsParamVar.GetID(typConnection, "LANTAVIA_FIELD", 7, ReturnTypes.NumField1, False)
-                    strPrefix = clsParamVar.GetValue(typConnection, "GS1_PREFIX", ReturnTypes.FlagField1, lCode, ReturnTypes.NumField1, False, False)
+                    strPrefix = clsParamVar.GetValue(typConnection, "GS1_PREFIX", ReturnTypes.NumField5, lCode, ReturnTypes.Code, False, False)
                     If strPrefix <> "" Then
                         sBatch &= strPrefix & typLabelDetails.MfgDate.ToString("yyMMdd")
                     End If
@@ -450,7 +450,7 @@ Public Class clsStockOrderReceiptLabels
             If typProductTraceabilityRule.BatchSerialEnterable Then
                 If typLabelDetails.Batch <> "" AndAlso typLabelDetails.BatchDataExists Then
                     lCode = clsParamVar.GetID(typConnection, "LANTAVIA_FIELD", 2, ReturnTypes.NumField1, False)
-                    strPrefix = clsParamVar.GetValue(typConnection, "GS1_PREFIX", ReturnTypes.FlagField1, lCode, ReturnTypes.NumField1, False, False)
+                    strPrefix = clsParamVar.GetValue(typConnection, "GS1_PREFIX", ReturnTypes.NumField5, lCode, ReturnTypes.Code, False, False)
                     If strPrefix <> "" Then
                         ' The batch is cut to at most 30 characters.
                         sBatch &= strPrefix & Left(typLabelDetails.Batch, 30)

@@ -6,7 +6,8 @@ Imports LANTAVIA.Enums
 ''' <summary>
 ''' Jobs that look list rows up by their enum value (clsParamVar.GetID / GetEnum on the list's
 ''' NumField1), each on a new stand-in database of its own with the seed user logged in: a manifest
-''' in transit arriving, a customer order just entered cancelled, an invoiced stock order left unpriced.
+''' in transit arriving, a customer order just entered cancelled, an invoiced stock order left unpriced,
+''' a GS1 barcode read into its fields.
 ''' </summary>
 Public Class ListLookupTests
 
@@ -103,6 +104,20 @@ Public Class ListLookupTests
         Assert.DoesNotContain("The stock order is already invoiced", gchlHandler.GetMessageHistory())
         Assert.False(typPricing.Calculate(New cls_StockOrder With {.FinancialStatusID = clsParamVar.GetID(gtypConnection, "STOCK_ORDER_FIN_STATUS", eStockOrderFinStatus.Invoiced)}))
         Assert.Contains("The stock order is already invoiced", gchlHandler.GetMessageHistory())
+    End Sub
+
+    <Fact>
+    Public Sub GS1Barcode_IsReadIntoItsProductCodeUseByDateAndBatch()
+        StartWithNewDatabase("ListLookupGS1Test")
+        ' The GS1 prefixes a user sets up: the prefix (Code), its number (NumField4), its data type
+        ' (NumField2), length (NumField3), field (NumField5) and whether the length is fixed (NumField6).
+        For Each typPrefix In {("01", enumDataType.String, 14, eLANTAVIAField.ProductCode, 1), ("17", enumDataType.Date, 6, eLANTAVIAField.UseByDate, 0), ("10", enumDataType.String, 0, eLANTAVIAField.SerialBatch, 0)}
+            Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [Param] ([Param], [Code], [NumField2], [NumField3], [NumField4], [NumField5], [NumField6]) VALUES ('GS1_PREFIX', @Code, @Type, @Length, @Code, @Field, @Fixed)",
+                New Hashtable From {{"@Code", typPrefix.Item1}, {"@Type", clsParamVar.GetID(gtypConnection, "DATA_TYPE", typPrefix.Item2)}, {"@Length", typPrefix.Item3},
+                                    {"@Field", clsParamVar.GetID(gtypConnection, "LANTAVIA_FIELD", typPrefix.Item4)}, {"@Fixed", typPrefix.Item5}}))
+        Next
+        Dim typBarcode As cls_GS1Barcode = clsGS1Barcode.GetBarcodeParts("0100012345678905" & "17261231" & "10LOT7", gtypConnection)
+        Assert.Equal("00012345678905|2026-12-31|LOT7", typBarcode.ProductCode & "|" & typBarcode.UseByDate.Value.ToString("yyyy-MM-dd") & "|" & typBarcode.SerialBatch)
     End Sub
 
 End Class
