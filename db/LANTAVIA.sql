@@ -3160,9 +3160,9 @@ INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('RECOR
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('RECORD_LOCK_TYPE', '246', 'Purchase order cost update', 246)
 GO
 
--- The status and type lists the warehouse, manufacturing, sales order, transport package and
--- GS1 barcode classes look up by their enum value that the lists above lack: each member of the
--- list's enum, its number in NumField1 and in Code.
+-- The status and type lists the warehouse, manufacturing, sales and purchase order, cash receipt,
+-- chassis, CRM, transport package and GS1 barcode classes look up by their enum value that the
+-- lists above lack: each member of the list's enum, its number in NumField1 and in Code.
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PUT_AWAY_STATUS', '1', 'Pick slip printed', 1)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PUT_AWAY_STATUS', '2', 'Issued', 2)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PUT_AWAY_STATUS', '3', 'Cancelled', 3)
@@ -3221,6 +3221,30 @@ INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('LANTA
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DATA_TYPE', '1', 'String', 1)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DATA_TYPE', '2', 'Date', 2)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DATA_TYPE', '3', 'Number', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PURCHASE_ORDER_FIN_STATUS', '1', 'Entered', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PURCHASE_ORDER_FIN_STATUS', '2', 'Priced', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PURCHASE_ORDER_FIN_STATUS', '3', 'Ready to invoice', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PURCHASE_ORDER_FIN_STATUS', '4', 'Pre-invoice', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PURCHASE_ORDER_FIN_STATUS', '5', 'Invoiced', 5)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PURCHASE_ORDER_FIN_STATUS', '6', 'Cancelled', 6)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PURCHASE_COST_UPDATE_STATUS', '1', 'Entered', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PURCHASE_COST_UPDATE_STATUS', '2', 'Updated', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PURCHASE_COST_UPDATE_STATUS', '3', 'Cancelled', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CASH_RECEIPT_STATUS', '0', 'Entered', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CASH_RECEIPT_STATUS', '1', 'Corrected', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CASH_RECEIPT_STATUS', '2', 'Correcting', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CHASSIS_STATUS', '1', 'Credit note', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CHASSIS_STATUS', '2', 'Invoice', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CHASSIS_STATUS', '3', 'In stock', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CHASSIS_STATUS', '4', 'Consignment', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CHASSIS_STATUS', '5', 'On order', 5)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CHASSIS_STATUS', '6', 'Production', 6)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CHASSIS_STATUS', '7', 'Repair', 7)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CHASSIS_STATUS', '8', 'Scrapped', 8)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CHASSIS_STATUS', '9', 'Returned', 9)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CHASSIS_STATUS', '10', 'Void', 10)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CRM_STATUS', '0', 'Open', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CRM_STATUS', '1', 'Closed', 1)
 GO
 
 -- ---------------------------------------------------------------- Grid configurations of the listings and grids the jobs open
