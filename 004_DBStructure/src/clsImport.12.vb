@@ -23,7 +23,7 @@ Partial Public Class clsImport
             ' Any ID below 1 ends the function before a query is run. Exit Function returns the
             ' function's own implicit result, which is still 0 here, so every early exit yields 0.
             If lPricingCodeID < 1 Then Exit Function
-            Dim dsResults As DataSet = clsParamVar.GetDataset(_typConnection, "IMPORT_TEMPLATE_LINK_PRICING", ReturnTypes.ID,
+            Dim dsResults As DataSet = clsParamVar.GetDataset(_typConnection, "IMPORT_TEMPLATE_LINK_PRICING", ReturnTypes.NumField5,
                                                               lPricingCodeID, False)
             If dsResults Is Nothing Then Exit Function
             Select Case _typConnection.dbcConnector.DatasetIsEmpty(dsResults)

@@ -7,7 +7,7 @@ Imports LANTAVIA.Enums
 ''' Jobs that look list rows up by their enum value (clsParamVar.GetID / GetEnum on the list's
 ''' NumField1), each on a new stand-in database of its own with the seed user logged in: a manifest
 ''' in transit arriving, a customer order just entered cancelled, an invoiced stock order left unpriced,
-''' a GS1 barcode read into its fields.
+''' a GS1 barcode read into its fields, a pricing code's import template found.
 ''' </summary>
 Public Class ListLookupTests
 
@@ -118,6 +118,19 @@ Public Class ListLookupTests
         Next
         Dim typBarcode As cls_GS1Barcode = clsGS1Barcode.GetBarcodeParts("0100012345678905" & "17261231" & "10LOT7", gtypConnection)
         Assert.Equal("00012345678905|2026-12-31|LOT7", typBarcode.ProductCode & "|" & typBarcode.UseByDate.Value.ToString("yyyy-MM-dd") & "|" & typBarcode.SerialBatch)
+    End Sub
+
+    <Fact>
+    Public Sub PricingCode_FindsItsLatestImportTemplate()
+        StartWithNewDatabase("ListLookupImportLinkTest")
+        ' Two pricing import templates linked to pricing code 7 (NumField5), as the template screen links them.
+        For Each typLink In {("LINK1", 11, "2026-01-01"), ("LINK2", 12, "2026-06-01")}
+            Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [Param] ([Param], [Code], [NumField1], [NumField5], [LastUpdated]) VALUES ('IMPORT_TEMPLATE_LINK_PRICING', @Code, @TemplateID, 7, @LastUpdated)",
+                New Hashtable From {{"@Code", typLink.Item1}, {"@TemplateID", typLink.Item2}, {"@LastUpdated", CDate(typLink.Item3)}}))
+        Next
+        Using typImport As New clsImport(enumImportGenDestinationType.Pricing, gtypConnection)
+            Assert.Equal(12L, typImport.GetTemplateForPricingCode(7))
+        End Using
     End Sub
 
 End Class
