@@ -449,6 +449,9 @@ Public Class clsFunction
                 ' Asking for groups also returns plain functions, so groups come back together
                 ' with their members.
                 sSQL = clsFunction.GetSQL_Function("WHERE Type IN(" & enumFunctionType.FunctionGroup & ", " & enumFunctionType.Function_ & ") ORDER BY SortingPosition")
+            ElseIf eType = enumFunctionType.WebAll Then
+                ' Both kinds that the web function screen offers, in one tree.
+                sSQL = clsFunction.GetSQL_Function("WHERE Type IN(" & enumFunctionType.WebMenuFunction & ", " & enumFunctionType.WebSecurityFunction & ") ORDER BY SortingPosition")
             Else
                 sSQL = clsFunction.GetSQL_Function("WHERE Type = " & eType & " ORDER BY SortingPosition")
             End If

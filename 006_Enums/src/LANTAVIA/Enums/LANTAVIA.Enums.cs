@@ -1027,8 +1027,9 @@ namespace LANTAVIA.Enums
     {
         UserGroupID = 1,
         FunctionGroupID = 2,
-        // Names the callers use for the members above.
-        SearchfromUserGroup = UserGroupID, FunctionGroup = FunctionGroupID
+        // Names the callers use for the members above, by what is listed: searched from a
+        // user group, its function groups; searched from a function group, its user groups.
+        SearchfromUserGroup = FunctionGroupID, FunctionGroup = UserGroupID
     }
 
     public enum SearchUserGroup_SortByTypes

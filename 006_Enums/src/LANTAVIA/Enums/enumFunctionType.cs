@@ -15,11 +15,12 @@ namespace LANTAVIA.Enums
         // Names the callers use for the members above.
         Menu = MenuFunction, Function_ = Function,
         // Names the callers use for the members above.
-        Function_Button = Function, WEBMENU = WebMenuFunction, WebAll = WebSecurityFunction,
+        Function_Button = Function, WEBMENU = WebMenuFunction,
         ClientMenu = ClientManagedFunction,
         // Names the security screens list functions by: the menu functions that rows hold.
         ConfigAccess = MenuFunction, ICSMENU = MenuFunction, NotHidden = MenuFunction,
-        // Compared only in clsFunction; their numbers are this file's own.
-        FunctionGroup = 3
+        // Compared only in clsFunction; their numbers are this file's own. WebAll asks for every
+        // web function: the web menu functions and the web security flags.
+        FunctionGroup = 3, WebAll = 22
     }
 }
