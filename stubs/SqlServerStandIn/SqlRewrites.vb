@@ -3,7 +3,7 @@
 ' named here, and nothing else: masking of literals (N'..', [dbo]., Access #dates#, date literal
 ' forms), splitting of batches without semicolons, and the rewrites of one statement (TOP,
 ' alias = expression in a select list, ISNULL, STRING_AGG, a number written before a word,
-' @@IDENTITY/SCOPE_IDENTITY, @@ROWCOUNT, DATEADD/DATEDIFF/DATEPART parts, YEAR/MONTH/DAY, Now(), RIGHT, CONVERT/CAST
+' FOR XML PATH(''), VALUES with column names, @@IDENTITY/SCOPE_IDENTITY, @@ROWCOUNT, the catalog (sys.objects, sys.columns, OBJECT_ID), DATEADD/DATEDIFF/DATEPART parts, YEAR/MONTH/DAY, Now(), RIGHT, CONVERT/CAST
 ' (to dates, DECIMAL(p, s) to text), + beside text, DELETE without FROM, UPDATE/DELETE
 ' .. FROM .. JOIN, (SELECT) UNION (SELECT), CREATE TABLE identity keys, (MAX) and case-insensitive
 ' text; bit and datetime stay, as Mono.Data.Sqlite reads them as Boolean and DateTime). The
@@ -146,6 +146,13 @@ Friend Module SqlRewrites
         sbText.Append(" "c).Append(cMark).Append(iIndex).Append(cMark).Append(" "c)
     End Sub
 
+    ''' <summary>The mark of the [name] sName in mskSQL.</summary>
+    Friend Function NameMark(ByVal mskSQL As MaskedSql, ByVal sName As String) As String
+        Dim sbMark As New StringBuilder
+        AppendMark(mskSQL, sbMark, IDENT_MARK, "[" & sName & "]")
+        Return sbMark.ToString()
+    End Function
+
     Friend Function Unmask(ByVal sText As String, ByVal mskSQL As MaskedSql) As String
         Return Regex.Replace(sText, "[\x01\x02](\d+)[\x01\x02]", Function(m) mskSQL.Literals(CInt(m.Groups(1).Value)))
     End Function
@@ -160,7 +167,7 @@ Friend Module SqlRewrites
 
     Private ReadOnly _sStatementWords As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
         "INSERT", "UPDATE", "DELETE", "DECLARE", "IF", "EXEC", "EXECUTE", "CREATE", "DROP", "ALTER",
-        "TRUNCATE", "PRINT", "COMMIT", "ROLLBACK", "WHILE", "RETURN", "OPEN", "FETCH", "CLOSE", "DEALLOCATE"}
+        "TRUNCATE", "PRINT", "COMMIT", "ROLLBACK", "WHILE", "RETURN", "OPEN", "FETCH", "CLOSE", "DEALLOCATE", "RAISERROR"}
     Private ReadOnly _sSetOptions As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
         "NOCOUNT", "ANSI_NULLS", "ANSI_PADDING", "ANSI_WARNINGS", "QUOTED_IDENTIFIER", "IDENTITY_INSERT",
         "XACT_ABORT", "DATEFORMAT", "TRANSACTION", "ARITHABORT", "CONCAT_NULL_YIELDS_NULL", "LANGUAGE",
@@ -185,21 +192,22 @@ Friend Module SqlRewrites
         Dim sPrev As String = ""
         Dim bValues As Boolean = False
         Dim bSelect As Boolean = False
+        Dim bSet As Boolean = False
         Dim i As Integer = 0
 
         Dim Flush = Sub(ByVal iEnd As Integer)
                         Dim sUnit As String = sText.Substring(iStart, iEnd - iStart).Trim()
                         If sUnit <> "" Then lstUnits.Add(sUnit)
                         iStart = iEnd
-                        sFirst = "" : bValues = False : bSelect = False
+                        sFirst = "" : bValues = False : bSelect = False : bSet = False
                     End Sub
 
         Do While i < sText.Length
             Dim c As Char = sText(i)
             If c = "("c Then
-                iDepth += 1 : i += 1
+                iDepth += 1 : i += 1 : sPrev = ""
             ElseIf c = ")"c Then
-                iDepth -= 1 : i += 1
+                iDepth -= 1 : i += 1 : sPrev = ""
             ElseIf c = ";"c AndAlso iDepth <= 0 Then
                 Flush(i) : iStart = i + 1 : i += 1
             ElseIf (Char.IsLetter(c) OrElse c = "_"c OrElse c = "@"c) AndAlso (i = 0 OrElse Not IsWordChar(sText(i - 1))) Then
@@ -222,7 +230,9 @@ Friend Module SqlRewrites
                         bBefore = Not (sPrev = "UNION" OrElse sPrev = "ALL" OrElse sPrev = "EXCEPT" OrElse sPrev = "INTERSECT" OrElse sPrev = "AS" OrElse sPrev = "FOR" OrElse
                                        sFirst = "WITH" OrElse (sFirst = "INSERT" AndAlso Not bValues AndAlso Not bSelect))
                     ElseIf sWord = "SET" Then
-                        bBefore = sNext.StartsWith("@") OrElse _sSetOptions.Contains(sNext)
+                        ' UPDATE t SET @v = c = ..: the UPDATE's own SET.
+                        bBefore = (sNext.StartsWith("@") AndAlso Not (sFirst = "UPDATE" AndAlso Not bSet)) OrElse _sSetOptions.Contains(sNext)
+                        bSet = True
                     ElseIf sWord = "BEGIN" Then
                         bBefore = True
                         bAfter = Not (sNext = "TRAN" OrElse sNext = "TRANSACTION")
@@ -446,6 +456,21 @@ Friend Module SqlRewrites
                               "lower(trim(substr([C].[type], 1, instr([C].[type] || '(', '(') - 1))) COLLATE NOCASE AS data_type, " &
                               "CASE WHEN instr([C].[type], '(') > 0 THEN CAST(substr([C].[type], instr([C].[type], '(') + 1) AS INTEGER) END AS character_maximum_length " &
                               "FROM sqlite_master AS [M] JOIN pragma_table_info([M].[name]) AS [C] WHERE [M].[type] = 'table') AS columns", RX_OPT)
+        ' SQL Server's catalog: sys.objects (tables U, views V and the schema's routines, their object_id
+        ' being their name), sys.columns, and OBJECT_ID(name) of an object that exists.
+        Dim sObjects As String = "(SELECT [name], [name] AS object_id, CASE [type] WHEN 'table' THEN 'U' ELSE 'V' END AS type FROM sqlite_master WHERE [type] IN ('table', 'view') " &
+                                 "UNION ALL SELECT [Name], [Name], [Type] FROM [StandIn_Routine])"
+        sText = Regex.Replace(sText, "\bsys\s*\.\s*objects\b", sObjects & " AS objects", RX_OPT)
+        sText = Regex.Replace(sText, "\bsys\s*\.\s*columns\b", "(SELECT [C].[name] COLLATE NOCASE AS name, [M].[name] COLLATE NOCASE AS object_id FROM sqlite_master AS [M] JOIN pragma_table_info([M].[name]) AS [C] " &
+                                                         "WHERE [M].[type] IN ('table', 'view')) AS columns", RX_OPT)
+        sText = RewriteCalls(sText, "OBJECT_ID", Function(lstArgs) If(lstArgs.Count <> 1, Nothing,
+            "(SELECT [object_id] FROM " & sObjects & " WHERE [name] = replace(replace(replace(" & lstArgs(0) & ", '[', ''), ']', ''), 'dbo.', '') COLLATE NOCASE)"))
+        ' (VALUES (..), ..) AS alias(c1, ..): SQLite names a VALUES table's columns column1, ..
+        sText = Regex.Replace(sText, "\(\s*(VALUES\b(?:[^()]|\((?:[^()]|\([^()]*\))*\))*)\)\s*AS\s+(\x02\d+\x02|\w+)\s*\(\s*((?:\x02\d+\x02|\w+)(?:\s*,\s*(?:\x02\d+\x02|\w+))*)\s*\)",
+                              Function(m) "(SELECT " & String.Join(", ", m.Groups(3).Value.Split(","c).Select(Function(sColumn, i) "column" & (i + 1) & " AS " & sColumn.Trim())) &
+                                          " FROM (" & m.Groups(1).Value & ")) AS " & m.Groups(2).Value, RX_OPT)
+        ' (SELECT x FROM .. FOR XML PATH('')): the rows' x joined into one text.
+        sText = RewriteForXmlPath(sText)
         ' SELECT alias = expression: SQLite reads a comparison.
         sText = RewriteSelectAliases(sText)
         ' Last identity value of this connection.
@@ -527,6 +552,29 @@ Friend Module SqlRewrites
             Dim sList As String = String.Join(",", lstItems.Select(Function(sItem) rgxItem.Replace(sItem, " $2 AS $1 ")))
             sText = sText.Substring(0, iStart) & sList & sText.Substring(i)
         Next
+        Return sText
+    End Function
+
+    ''' <summary>(SELECT x FROM .. FOR XML PATH('')) becomes (SELECT group_concat(x, '') FROM ..).</summary>
+    Private Function RewriteForXmlPath(ByVal sText As String) As String
+        Dim rgxForXml As New Regex("\bFOR\s+XML\s+PATH\s*\(\s*\x01\d+\x01\s*\)", RX_OPT)
+        Dim mtcForXml As Match = rgxForXml.Match(sText)
+        Do While mtcForXml.Success
+            ' The bracket that opens the subquery.
+            Dim iOpen As Integer = mtcForXml.Index - 1
+            Dim iDepth As Integer = 0
+            Do While iOpen >= 0 AndAlso Not (sText(iOpen) = "("c AndAlso iDepth = 0)
+                If sText(iOpen) = ")"c Then iDepth += 1 Else If sText(iOpen) = "("c Then iDepth -= 1
+                iOpen -= 1
+            Loop
+            Dim sSubquery As String = sText.Substring(iOpen + 1, mtcForXml.Index - iOpen - 1)
+            Dim iSelect As Integer = FindTopLevel(sSubquery, "SELECT", 0)
+            Dim iFrom As Integer = If(iSelect < 0, -1, FindTopLevel(sSubquery, "FROM", iSelect))
+            If iOpen < 0 OrElse iFrom < 0 Then Exit Do
+            sSubquery = sSubquery.Substring(0, iSelect) & "SELECT group_concat(" & sSubquery.Substring(iSelect + 6, iFrom - iSelect - 6) & ", '') " & sSubquery.Substring(iFrom)
+            sText = sText.Substring(0, iOpen + 1) & sSubquery & sText.Substring(mtcForXml.Index + mtcForXml.Length)
+            mtcForXml = rgxForXml.Match(sText)
+        Loop
         Return sText
     End Function
 
@@ -658,6 +706,14 @@ Friend Module SqlRewrites
         Dim sSets As String = sText.Substring(mtcUpdate.Length, iFrom - mtcUpdate.Length)
         Dim sFrom As String = If(iWhere < 0, sText.Substring(iFrom + 4), sText.Substring(iFrom + 4, iWhere - iFrom - 4))
         Dim lstConditions As New List(Of String)
+        ' FROM ( t JOIN x ON .. ): brackets round the whole of the joined sources change nothing.
+        Dim iClose As Integer
+        Do While Regex.IsMatch(sFrom, "^\s*\((?!\s*SELECT\b)", RX_OPT)
+            Dim iOpen As Integer = sFrom.IndexOf("("c)
+            SplitArguments(sFrom, iOpen + 1, iClose)
+            If iClose < 0 OrElse sFrom.Substring(iClose + 1).Trim() <> "" Then Exit Do
+            sFrom = sFrom.Substring(iOpen + 1, iClose - iOpen - 1)
+        Loop
 
         Dim sTarget As String = mtcUpdate.Groups(1).Value
         Dim sTable As String = sTarget
@@ -665,11 +721,12 @@ Friend Module SqlRewrites
         Dim bFound As Boolean = False
         Dim lstOthers As New List(Of String)
         Dim lstSources As List(Of TableSource) = SplitSources(sFrom)
-        If lstSources.Count > 1 AndAlso lstSources.Skip(1).All(Function(typJoin) typJoin.JoinWord.StartsWith("LEFT")) Then
+        If lstSources.Skip(1).Any(Function(typJoin) typJoin.JoinWord.StartsWith("LEFT")) AndAlso
+           lstSources.Skip(1).All(Function(typJoin) typJoin.JoinWord.StartsWith("LEFT") OrElse typJoin.JoinWord = "JOIN" OrElse typJoin.JoinWord = "INNER JOIN") Then
             Dim sFirstName As String = "", sFirstAlias As String = ""
             SourceNames(lstSources(0).Source, sFirstName, sFirstAlias)
             If Not PlainName(sFirstAlias, mskSQL).Equals(PlainName(sTarget, mskSQL), StringComparison.OrdinalIgnoreCase) Then Return sText
-            Return RewriteUpdateLeftJoin(sFirstName, sFirstAlias, sSets, lstSources, If(iWhere < 0, "", sText.Substring(iWhere)))
+            Return RewriteUpdateLeftJoin(sFirstName, sFirstAlias, sSets, lstSources, If(iWhere < 0, "", " WHERE " & sText.Substring(iWhere + 5)))
         End If
         For Each typSource As TableSource In lstSources
             If typSource.JoinWord <> "" AndAlso typSource.JoinWord <> "JOIN" AndAlso typSource.JoinWord <> "INNER JOIN" Then Return sText
@@ -705,9 +762,10 @@ Friend Module SqlRewrites
     End Function
 
     ''' <summary>
-    ''' UPDATE t SET a = e FROM t LEFT JOIN x ON c .. WHERE w becomes UPDATE t SET a = (SELECT e FROM
-    ''' (SELECT 1) LEFT JOIN x ON c ..) WHERE w: each row of t gets its value of e, with x's columns
-    ''' NULL where nothing joins, as in SQL Server. t is the first source.
+    ''' UPDATE t SET a = e FROM t LEFT JOIN x ON c [INNER JOIN ..] .. WHERE w becomes UPDATE t SET a =
+    ''' (SELECT e FROM (SELECT 1) LEFT JOIN x ON c .. WHERE w) WHERE EXISTS (SELECT 1 FROM (SELECT 1)
+    ''' LEFT JOIN x ON c .. WHERE w): each row of t that the joins and w keep gets its value of e, with
+    ''' x's columns NULL where nothing joins, as in SQL Server. t is the first source.
     ''' </summary>
     Private Function RewriteUpdateLeftJoin(ByVal sName As String, ByVal sAlias As String, ByVal sSets As String, ByVal lstSources As List(Of TableSource), ByVal sWhere As String) As String
         Dim sJoins As String = String.Join(" ", lstSources.Skip(1).Select(Function(typSource) typSource.JoinWord & " " & typSource.Source & " ON " & typSource.Condition))
@@ -719,15 +777,16 @@ Friend Module SqlRewrites
             Dim sSet As String = If(iComma < 0, sSets.Substring(iSetStart), sSets.Substring(iSetStart, iComma - iSetStart))
             Dim iEquals As Integer = sSet.IndexOf("="c)
             Dim sColumn As String = Regex.Replace(sSet.Substring(0, iEquals), "^\s*(\x02\d+\x02|\w+)\s*\.\s*", " ")
-            sbSets.Append(sColumn & "= (SELECT " & sSet.Substring(iEquals + 1) & " FROM (SELECT 1) AS StandIn_One " & sJoins & ")").Append(If(iComma < 0, "", ","))
+            sbSets.Append(sColumn & "= (SELECT " & sSet.Substring(iEquals + 1) & " FROM (SELECT 1) AS StandIn_One " & sJoins & sWhere & ")").Append(If(iComma < 0, "", ","))
             iSetStart = iComma + 1
         Loop While iComma >= 0
-        Return "UPDATE " & sName & If(sAlias.Equals(sName, StringComparison.OrdinalIgnoreCase), "", " AS " & sAlias) & " SET " & sbSets.ToString() & " " & sWhere
+        Return "UPDATE " & sName & If(sAlias.Equals(sName, StringComparison.OrdinalIgnoreCase), "", " AS " & sAlias) & " SET " & sbSets.ToString() &
+               " WHERE EXISTS (SELECT 1 FROM (SELECT 1) AS StandIn_One " & sJoins & sWhere & ")"
     End Function
 
-    ''' <summary>DELETE t FROM t JOIN .. WHERE w becomes DELETE FROM t WHERE rowid IN (SELECT t.rowid FROM t JOIN .. WHERE w).</summary>
+    ''' <summary>DELETE [FROM] t FROM t JOIN .. WHERE w becomes DELETE FROM t WHERE rowid IN (SELECT t.rowid FROM t JOIN .. WHERE w).</summary>
     Private Function RewriteDeleteFrom(ByVal sText As String, ByVal mskSQL As MaskedSql) As String
-        Dim mtcDelete As Match = Regex.Match(sText, "^\s*DELETE\s+(?!FROM\b)(\S+)\s+FROM\b", RX_OPT)
+        Dim mtcDelete As Match = Regex.Match(sText, "^\s*DELETE\s+(?:FROM\s+)?(?!FROM\b)(\S+)\s+FROM\b", RX_OPT)
         If Not mtcDelete.Success Then Return sText
         Dim sTarget As String = mtcDelete.Groups(1).Value
         Dim sRest As String = sText.Substring(mtcDelete.Length)
