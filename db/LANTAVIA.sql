@@ -2898,6 +2898,30 @@ INSERT INTO [Param] ([ID], [Param], [Code], [Description], [NumField1]) VALUES (
 SET IDENTITY_INSERT [Param] OFF
 GO
 
+-- The user preference group (USER) that frmUser, frmUserGroup and frmChangePassword read: each
+-- field a Yes/No (DefaultID the YESNO row's ID; an admin turns one on in "Client Preferences",
+-- group USER), all off, as the code takes a field it does not find. SHOW_WAREHOUSE_RESTRICTION
+-- shows a user's warehouse restrictions on frmUser; SHOW_AUTHORISATION_LEVELS, SHOW_SECURITY_LEVEL
+-- and SHOW_DEFAULT_LANGUAGE show those fields; USER_LINKEDTODRIVER hides the driver link and
+-- USER_TOUCHSCREEN a user group's touch screen box; DO_NOT_POPULATE_PASSWORD keeps a user's
+-- stored password from being written; ENFORCE_PASSWORD_STANDARD asks for a standard password.
+INSERT INTO [Param] ([Param], [Code], [Description]) VALUES ('CLIENT_PREFERENCES_GROUPNAME', 'USER', 'Users')
+INSERT INTO [Param] ([Param], [Code], [Description], [TextField1]) VALUES ('CLIENT_PREFERENCES_FIELDS', 'SHOW_WAREHOUSE_RESTRICTION', 'Show warehouse restrictions', 'YESNO')
+INSERT INTO [Param] ([Param], [Code], [Description], [TextField1]) VALUES ('CLIENT_PREFERENCES_FIELDS', 'SHOW_AUTHORISATION_LEVELS', 'Show authorisation levels', 'YESNO')
+INSERT INTO [Param] ([Param], [Code], [Description], [TextField1]) VALUES ('CLIENT_PREFERENCES_FIELDS', 'SHOW_SECURITY_LEVEL', 'Show security level', 'YESNO')
+INSERT INTO [Param] ([Param], [Code], [Description], [TextField1]) VALUES ('CLIENT_PREFERENCES_FIELDS', 'SHOW_DEFAULT_LANGUAGE', 'Show default language', 'YESNO')
+INSERT INTO [Param] ([Param], [Code], [Description], [TextField1]) VALUES ('CLIENT_PREFERENCES_FIELDS', 'USER_LINKEDTODRIVER', 'Hide the link to a driver', 'YESNO')
+INSERT INTO [Param] ([Param], [Code], [Description], [TextField1]) VALUES ('CLIENT_PREFERENCES_FIELDS', 'USER_TOUCHSCREEN', 'Hide touch screen user groups', 'YESNO')
+INSERT INTO [Param] ([Param], [Code], [Description], [TextField1]) VALUES ('CLIENT_PREFERENCES_FIELDS', 'DO_NOT_POPULATE_PASSWORD', 'Do not store passwords', 'YESNO')
+INSERT INTO [Param] ([Param], [Code], [Description], [TextField1]) VALUES ('CLIENT_PREFERENCES_FIELDS', 'ENFORCE_PASSWORD_STANDARD', 'Enforce the password standard', 'YESNO')
+UPDATE [Param] SET [NumField1] = (SELECT [ID] FROM [Param] WHERE [Param] = 'CLIENT_PREFERENCES_GROUPNAME' AND [Code] = 'USER'), [FlagField1] = 0, [FlagField2] = 0, [FlagField3] = 0, [LastUpdated] = GETDATE()
+    WHERE [Param] = 'CLIENT_PREFERENCES_FIELDS' AND [TextField1] = 'YESNO' AND [NumField1] IS NULL
+INSERT INTO [ClientPreferences] ([GroupNameID], [FieldName], [DefaultID], [LastUpdated], [DefaultCode], [DefaultDesc])
+    SELECT [F].[NumField1], [F].[Code], [NO].[ID], GETDATE(), [NO].[Code], [NO].[Description] FROM [Param] AS [F], [Param] AS [NO]
+    WHERE [F].[Param] = 'CLIENT_PREFERENCES_FIELDS' AND [F].[NumField1] = (SELECT [ID] FROM [Param] WHERE [Param] = 'CLIENT_PREFERENCES_GROUPNAME' AND [Code] = 'USER')
+    AND [NO].[Param] = 'YESNO' AND [NO].[NumField1] = 0
+GO
+
 -- The messages the security, pricing and preference screens show (Handler.MLMsg_Handler; %V1%, %V2% are the values the call passes).
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmUser_1', 'The password and the confirmed password are not the same.')
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmUser_2', 'The country entered was not found.')
