@@ -99,7 +99,7 @@ Public Class frmFunctionGroup
     Private _lstFunctionsAfter As New List(Of Long)
     Private _lstUserGroupsBefore As New List(Of Long)
     Private _lstUserGroupsAfter As New List(Of Long)
-    Private _bEnableRemoveUserGroup As Boolean
+    Private _bEnableRemoveUserGroup As Boolean = True
     ''' <summary>
     ''' Set only after SaveFormToClass succeeds in SaveFunctionGroup.
     ''' </summary>
@@ -668,7 +668,7 @@ Public Class frmFunctionGroup
                             ' If record is locked, throw a warning and disable all buttons
                         Case TrueFalseErrorType.TRUE_VALUE
                             ' Locked elsewhere: warn with the holder's name returned by CheckLock,
-                            ' make the form read-only and keep removals disabled. The record is
+                            ' make the form read-only and disable removals. The record is
                             ' still displayed.
                             gchlHandler.MLMsg_Handler("stdRecordLocked", MsgBoxStyle.Exclamation, sGroupLockedBy)
 
