@@ -174,7 +174,7 @@ Public Class SecurityJobTests
         frmListing.dgListing.CurrentRowIndex = dvwListed.Cast(Of DataRowView).ToList.FindIndex(Function(drvRow) drvRow(1).ToString = sCode)
     End Sub
 
-    ''' <summary>Picks sCode in the pick list of type T that the button btnAdd of frmScreen opens.</summary>
+    ''' <summary>Picks sCode in the pick list of type T that the button sButton of frmScreen opens.</summary>
     Private Shared Sub AddFromPickList(Of T As AdvancedSearch.Listing)(ByVal frmScreen As Form, ByVal sButton As String, ByVal sCode As String)
         WithDialog(Of T)(Sub() Ctl(frmScreen, sButton).PerformClick(),
                          Sub(frmList)
