@@ -3,9 +3,11 @@ Imports LANTAVIA.Entities
 Imports LANTAVIA.Enums
 
 ''' <summary>
-''' Warehouse (job 25): a product's stock in a bin, put in by a stock adjustment and taken out by the
-''' despatch of a picked customer order that the server's queue runs, each test on a stand-in
-''' database of its own (WarehouseJobTestN) with the seed user logged in.
+''' Warehouse (job 25) from the client's start: a warehouse and its bins, a product's stock in a bin
+''' put in by a stock adjustment and taken out by the despatch of a picked customer order that the
+''' server's queue runs, stock orders, put-away, stocktake, and customer orders cancelled and
+''' repriced; each test on a stand-in database of its own (WarehouseJobTestN) with the seed user
+''' logged in.
 ''' </summary>
 Public Class WarehouseJobTests
 
@@ -54,30 +56,32 @@ Public Class WarehouseJobTests
     End Function
 
     ''' <summary>A stock adjustment of dQty into (or out of) the bin, as the stock adjustment screen saves it.</summary>
-    Private Function Adjust(ByVal dQty As Decimal) As Boolean
+    Private Function Adjust(ByVal dQty As Decimal, Optional ByVal lBinID As Long = 0) As Boolean
         Return DBStructure.clsStockAdjustment.SaveStockAdjustment({New cls_WMS_StockTransaction With {
-            .PrincipalID = _lPrincipalID, .WarehouseID = _lWarehouseID, .ProductID = _lProductID, .BinLocationID = _lBinID, .Qty = dQty, .TransactionQty = dQty,
+            .PrincipalID = _lPrincipalID, .WarehouseID = _lWarehouseID, .ProductID = _lProductID, .BinLocationID = If(lBinID = 0, _lBinID, lBinID), .Qty = dQty, .TransactionQty = dQty,
             .TransactionType = StockTransType.STOCKADJUST, .TransactionDate = Now, .DocumentDate = Today, .UserID = gchlHandler.UserID, .Reference = "Count"}}, gtypConnection)
     End Function
 
     ''' <summary>
-    ''' A customer order of dQty, picked from the bin's stock row, saved as the cross-dock order is and
-    ''' queued for despatch as the pick screens queue it; its ID.
+    ''' A customer order of a line per pick (dQty from the stock row of a bin, the first bin's by default),
+    ''' saved as the cross-dock order is and queued for despatch as the pick screens queue it; its ID.
     ''' </summary>
-    Private Function QueuePickedOrder(ByVal dQty As Double) As Long
-        Dim lBatchBinID As Long = CLng(Scalar("SELECT [ID] FROM [WMS_ProdWHBatchBin]"))
+    Private Function QueuePickedOrder(ParamArray aryPicks() As (dQty As Double, lBinID As Long)) As Long
         Dim typOrder As New cls_CustomerOrder With {.OrderNo = "CO1", .CustomerID = _lDebtorID, .PrincipalID = _lPrincipalID, .WarehouseID = _lWarehouseID,
             .OrderDate = Today, .DeliveryDate = Today, .DateEntered = Now, .LastUpdated = Now, .WasPicked = YesNoType.Yes, .DeliveryRequired = YesNoType.No,
             .OperationalStatusID = DBStructure.clsCustomerOrderPhysicalStatusVariables.GetStatusID(eCustOrdPhysicalStatus.Picked, gtypConnection)}
-        typOrder.CustomerOrderLines.Add(New cls_CustomerOrderLine With {.LineNumber = "1", .ProductID = _lProductID, .QtyOrdered = dQty, .SOHQuantity = dQty, .QtyShipped = dQty})
+        For iLine As Integer = 0 To aryPicks.Length - 1
+            typOrder.CustomerOrderLines.Add(New cls_CustomerOrderLine With {.LineNumber = CStr(iLine + 1), .ProductID = _lProductID, .QtyOrdered = aryPicks(iLine).dQty, .SOHQuantity = aryPicks(iLine).dQty, .QtyShipped = aryPicks(iLine).dQty})
+        Next
         With gtypConnection.dbcConnector
             Assert.True(.BeginTransaction())
             Assert.True(.ExecTransaction(DBStructure.clsCustomerOrder.GetSQL_Insert_CustomerOrder(typOrder, gtypConnection)))
             typOrder.ID = .Identity
             Assert.True(DBStructure.clsCustomerOrder.UpdateCustomerOrder(typOrder, False, False, gtypConnection, Nothing, True))
-            Assert.True(DBStructure.clsCustomerOrderBatchDetail.SaveCustomerOrderBatchDetais(New List(Of cls_CustomerOrderBatchDetail) From {New cls_CustomerOrderBatchDetail With {
-                .CustomerOrderID = typOrder.ID, .CustomerOrderLineID = typOrder.CustomerOrderLines(0).ID, .ProductID = _lProductID, .ProdWHBatchBinID = lBatchBinID,
-                .QtyOrdered = dQty, .SOHQtyOrdered = dQty, .QtyPicked = dQty, .QtyShipped = dQty, .SOHQtyShipped = dQty, .PickedFlag = YesNoType.Yes}}, gtypConnection))
+            Assert.True(DBStructure.clsCustomerOrderBatchDetail.SaveCustomerOrderBatchDetais(aryPicks.Select(Function(typPick, iLine) New cls_CustomerOrderBatchDetail With {
+                .CustomerOrderID = typOrder.ID, .CustomerOrderLineID = typOrder.CustomerOrderLines(iLine).ID, .ProductID = _lProductID,
+                .ProdWHBatchBinID = CLng(Scalar("SELECT [ID] FROM [WMS_ProdWHBatchBin] WHERE [BinLocationID] = @BinID", New Hashtable From {{"@BinID", If(typPick.lBinID = 0, _lBinID, typPick.lBinID)}})),
+                .QtyOrdered = CDec(typPick.dQty), .SOHQtyOrdered = CDec(typPick.dQty), .QtyPicked = typPick.dQty, .QtyShipped = CDec(typPick.dQty), .SOHQtyShipped = CDec(typPick.dQty), .PickedFlag = YesNoType.Yes}).ToList, gtypConnection))
             Assert.True(.CommitTransaction())
             Assert.True(.ExecSQL("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [UserID]) VALUES (@Type, @OrderID, @Action, GETDATE(), @UserID)",
                                  New Hashtable From {{"@Type", CInt(eServerQueueReferenceType.CustomerOrder)}, {"@OrderID", typOrder.ID}, {"@Action", CInt(eServerQueueAction.Despatch)}, {"@UserID", gchlHandler.UserID}}))
@@ -93,7 +97,7 @@ Public Class WarehouseJobTests
         Assert.Equal(1L, CLng(Scalar("SELECT COUNT(*) FROM [WMS_StockAdjustmentLine]")))
 
         ' Four despatched by the server's queue: out of every level, as one despatch transaction, the entry done, nothing reported.
-        Dim lOrderID As Long = QueuePickedOrder(4)
+        Dim lOrderID As Long = QueuePickedOrder((4, 0))
         DBStructure.clsServerQueue.ProcessQueue(gtypConnection, Nothing, True)
         Assert.Equal(0L, CLng(Scalar("SELECT COUNT(*) FROM [ServerQueue]")))
         Assert.Equal({6D, 6D, 6D}, Stock())
@@ -113,7 +117,7 @@ Public Class WarehouseJobTests
         Assert.Equal(1L, CLng(Scalar("SELECT COUNT(*) FROM [WMS_StockTransaction]")))
 
         ' Despatching five: the order is left as it was, the entry stays for another attempt and tells why.
-        QueuePickedOrder(5)
+        QueuePickedOrder((5, 0))
         DBStructure.clsServerQueue.ProcessQueue(gtypConnection, Nothing, True)
         Assert.Equal({3D, 3D, 3D}, Stock())
         Assert.Equal(1L, CLng(Scalar("SELECT COUNT(*) FROM [WMS_StockTransaction]")))
@@ -122,6 +126,208 @@ Public Class WarehouseJobTests
         Assert.Equal(1, CInt(dtQueue.Rows(0)("NumberAttempts")))
         Assert.Equal(0, CInt(dtQueue.Rows(0)("CurrentlyProcessing")))
         Assert.Contains("holds 3", dtQueue.Rows(0)("LastError").ToString)
+    End Sub
+
+    <Fact>
+    Public Sub AWarehouseIsSavedWithItsIDAndTwoBinsInIt()
+        Dim typWarehouse As New cls_WMS_Warehouse With {.Code = "WH2", .Description = "Second warehouse"}
+        typWarehouse.WarehouseTargets.Add(New cls_WMS_WarehouseTargets With {.TargetMonth = 1, .StoreTarget = 5000})
+        Assert.True(DBStructure.clsWarehouse.InsertWarehouse(typWarehouse, gtypConnection))
+        Assert.Equal(CLng(Scalar("SELECT [ID] FROM [WMS_Warehouse] WHERE [Code] = 'WH2'")), typWarehouse.ID)
+        Assert.Equal(typWarehouse.ID, CLng(Scalar("SELECT [WarehouseID] FROM [WMS_WarehouseTargets]")))
+
+        For Each sBin As String In {"B-01", "B-02"}
+            Dim typBin As New cls_WMS_BinLocation With {.Code = sBin, .Description = sBin, .WarehouseID = typWarehouse.ID, .Active = YesNoType.Yes}
+            Assert.True(DBStructure.clsBinLocation.InsertBinLocation(typBin, gtypConnection))
+            Assert.True(typBin.ID > 0)
+        Next
+        Assert.Equal(2L, CLng(Scalar("SELECT COUNT(*) FROM [WMS_BinLocation] WHERE [WarehouseID] = @ID", New Hashtable From {{"@ID", typWarehouse.ID}})))
+        Assert.Equal("", gchlHandler.GetMessageHistory())
+    End Sub
+
+    ''' <summary>What the handler and the database reported, for a failed step.</summary>
+    Private Shared Function Why() As String
+        Return gchlHandler.GetMessageHistory() & " " & gtypConnection.dbcConnector.GetErrorException?.Message
+    End Function
+
+    ''' <summary>A further bin of the warehouse, as the bin screen saves it; its ID.</summary>
+    Private Function NewBin(ByVal sCode As String) As Long
+        Dim typBin As New cls_WMS_BinLocation With {.Code = sCode, .Description = sCode, .WarehouseID = _lWarehouseID, .Active = YesNoType.Yes}
+        Assert.True(DBStructure.clsBinLocation.InsertBinLocation(typBin, gtypConnection), Why())
+        Return typBin.ID
+    End Function
+
+    ''' <summary>The product's stock on hand in one bin.</summary>
+    Private Shared Function BinStock(ByVal lBinID As Long) As Decimal
+        Return CDec(Scalar("SELECT ISNULL(SUM([SOHQty]), 0) FROM [WMS_ProdWHBatchBin] WHERE [BinLocationID] = @BinID", New Hashtable From {{"@BinID", lBinID}}))
+    End Function
+
+    <Fact>
+    Public Sub AStockOrderOfTwoLinesIsSavedAndListed()
+        ' The header as the stock order screen starts it, then the order saved with its two lines.
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [StockOrder] ([OrderNo], [BackOrderNo], [PrincipalID], [WarehouseID], [OrderDate]) VALUES ('SO1', '00', @PrincipalID, @WarehouseID, GETDATE())",
+                                                        New Hashtable From {{"@PrincipalID", _lPrincipalID}, {"@WarehouseID", _lWarehouseID}}))
+        Dim typStockOrder As cls_StockOrder = DBStructure.clsStockOrder.GetStockOrder(gtypConnection.dbcConnector.Identity, gtypConnection)
+        typStockOrder.Reference = "Two lines"
+        typStockOrder.StockOrderLines = {New cls_StockOrderLine With {.LineNumber = "1", .ProductID = _lProductID, .QtyOrdered = 10, .SOHQtyOrdered = 10},
+                                         New cls_StockOrderLine With {.LineNumber = "2", .ProductID = _lProductID, .QtyOrdered = 5, .SOHQtyOrdered = 5}}
+        ' The first line's ten planned into the bin before they arrive.
+        typStockOrder.StockOrderLines(0).PrePlanningLines.Add(New cls_StockOrderPrePlanning With {.BinLocationID = _lBinID, .Qty = 10})
+        Assert.True(DBStructure.clsStockOrder.UpdateStockOrder(typStockOrder, False, gtypConnection, Nothing), Why())
+
+        Dim lstOrders As List(Of cls_StockOrder) = DBStructure.clsStockOrder.GetStockOrderList(" WHERE [StockOrder].[OrderNo] = 'SO1' ", gtypConnection)
+        Assert.Equal("Two lines", Assert.Single(lstOrders).Reference)
+        Assert.Equal({10.0, 5.0}, lstOrders(0).StockOrderLines.Select(Function(typLine) typLine.QtyOrdered).ToArray)
+        Assert.Equal(_lBinID & ":10", String.Join(";", lstOrders(0).StockOrderLines(0).PrePlanningLines.Select(Function(typPlan) typPlan.BinLocationID & ":" & typPlan.Qty)))
+        Assert.Equal("", gchlHandler.GetMessageHistory())
+    End Sub
+
+    <Fact>
+    Public Sub StockInTheReceiptBinIsPutAwayIntoTwoBins()
+        Assert.True(Adjust(15))
+        Dim lBin2 As Long = NewBin("A-02"), lBin3 As Long = NewBin("A-03")
+        Dim typPutAway As New cls_WMS_PutAway With {.PutAwayDate = Today, .WarehouseID = _lWarehouseID, .BinLocationID = _lBinID, .PrincipalID = _lPrincipalID,
+            .SystemType = e_SystemType.WMS, .LastUserID = gchlHandler.UserID, .EnteredByID = gchlHandler.UserID,
+            .StatusID = DBStructure.clsParamVar.GetID(gtypConnection, "PUT_AWAY_STATUS", ePutawayStatus.NotStarted, ReturnTypes.NumField1, False)}
+        typPutAway.Lines.Add(New cls_WMS_PutAwayLine With {.ProductID = _lProductID, .PrincipalID = _lPrincipalID, .StockQty = 15, .PickedQty = 15})
+        typPutAway.BatchBins.Add(New cls_WMS_PutAwayBatchBin With {.ProductID = _lProductID, .PrincipalID = _lPrincipalID, .BinLocationID = lBin2, .StockQty = 15, .PickedQty = 10})
+        typPutAway.BatchBins.Add(New cls_WMS_PutAwayBatchBin With {.ProductID = _lProductID, .PrincipalID = _lPrincipalID, .BinLocationID = lBin3, .StockQty = 15, .PickedQty = 5})
+
+        ' Saved: numbered, and the stock to move is reserved in the receipt bin.
+        Assert.True(DBStructure.clsPutAway.InsertWMS_PutAway(typPutAway, False, gtypConnection), Why())
+        Assert.Equal("PA000001", typPutAway.PutAwayNo)
+        Assert.Equal(15D, CDec(Scalar("SELECT [ReservedQty] FROM [WMS_ProdWHBatchBin] WHERE [BinLocationID] = @BinID", New Hashtable From {{"@BinID", _lBinID}})))
+
+        ' Completed: the stock stands in the two bins.
+        typPutAway.StatusID = DBStructure.clsParamVar.GetID(gtypConnection, "PUT_AWAY_STATUS", ePutawayStatus.Complete, ReturnTypes.NumField1, False)
+        Assert.True(DBStructure.clsPutAway.UpdateWMS_PutAway(typPutAway, True, gtypConnection), Why())
+        Assert.Equal({0D, 10D, 5D}, {BinStock(_lBinID), BinStock(lBin2), BinStock(lBin3)})
+        Assert.Equal({15D, 15D, 15D}, Stock())
+        Assert.Equal("", gchlHandler.GetMessageHistory())
+    End Sub
+
+    <Fact>
+    Public Sub AStocktakeIsCountedAndSummarised()
+        Assert.True(Adjust(12))
+        Dim lBatchBinID As Long = CLng(Scalar("SELECT [ID] FROM [WMS_ProdWHBatchBin]"))
+        ' The stocktake of the warehouse and its line of the bin, as the stocktake screen creates them.
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [Stocktake] ([WarehouseID], [Description], [DateCreated]) VALUES (@WarehouseID, 'Count', GETDATE())", New Hashtable From {{"@WarehouseID", _lWarehouseID}}))
+        Dim lStocktakeID As Long = gtypConnection.dbcConnector.Identity
+        Assert.True(DBStructure.clsStocktakeLine.InsertStocktakeLine(New cls_StocktakeLine With {.StocktakeID = lStocktakeID, .WHBatchBinID = lBatchBinID, .WarehouseID = _lWarehouseID,
+            .PrincipalID = _lPrincipalID, .BinLocationID = _lBinID, .ProductID = _lProductID, .SOHQty = 12, .PageNo = 1, .LineNo = 1}, gtypConnection), Why())
+
+        ' Counted twice on the count screen, then summarised.
+        Dim dtvLines As DataView = DBStructure.clsStocktakeLine.GetStocktakeLines(lStocktakeID, False, gtypConnection)
+        Assert.Equal("BOLT", Assert.Single(dtvLines.Cast(Of DataRowView)).Item("ProductCode").ToString)
+        Dim typLines() As cls_StocktakeLine = {DBStructure.clsStocktakeLine.Populate_StocktakeLine(dtvLines, gtypConnection)}
+        typLines(0).CountLines.Add(New cls_StocktakeLineCount With {.CountQty = 7, .EnteredQty = 7, .EnteredByID = gchlHandler.UserID, .EnteredDate = Now})
+        typLines(0).CountLines.Add(New cls_StocktakeLineCount With {.CountQty = 4, .EnteredQty = 4, .EnteredByID = gchlHandler.UserID, .EnteredDate = Now})
+        With gtypConnection.dbcConnector
+            Assert.True(.BeginTransaction(), Why())
+            Assert.True(DBStructure.clsStocktakeLineCount.SaveCountLines(typLines, 0, gtypConnection), Why())
+            Assert.True(DBStructure.clsStocktakeLineCount.SummariseCountLines(New cls_Stocktake With {.ID = lStocktakeID}, gtypConnection), Why())
+            Assert.True(.CommitTransaction(), Why())
+        End With
+        Assert.Equal(11D, CDec(DBStructure.clsStocktakeLine.GetStocktakeLines(lStocktakeID, False, gtypConnection)(0)("CountQty")))
+        Assert.Equal("", gchlHandler.GetMessageHistory())
+    End Sub
+
+    <Fact>
+    Public Sub AnOrderPickedFromTwoBinsIsDespatchedOutOfEachBin()
+        Dim lBin2 As Long = NewBin("A-02")
+        Assert.True(Adjust(6))
+        Assert.True(Adjust(4, lBin2))
+
+        ' Five from the first bin, three from the second, no pick moving the stock to a despatch bin.
+        QueuePickedOrder((5, 0), (3, lBin2))
+        DBStructure.clsServerQueue.ProcessQueue(gtypConnection, Nothing, True)
+        Assert.Equal(0L, CLng(Scalar("SELECT COUNT(*) FROM [ServerQueue]")))
+        Assert.Equal({1D, 1D}, {BinStock(_lBinID), BinStock(lBin2)})
+        Assert.Equal("", gchlHandler.GetMessageHistory())
+    End Sub
+
+    <Fact>
+    Public Sub AnOrderPickedToADespatchBinIsDespatchedOutOfThatBin()
+        Dim lBin2 As Long = NewBin("A-02"), lDespatchBin As Long = NewBin("DESP")
+        Assert.True(Adjust(6))
+        Assert.True(Adjust(4, lBin2))
+        Dim typOrder As New cls_CustomerOrder With {.OrderNo = "CO4", .CustomerID = _lDebtorID, .PrincipalID = _lPrincipalID, .WarehouseID = _lWarehouseID,
+            .OrderDate = Today, .DeliveryDate = Today, .DateEntered = Now, .LastUpdated = Now, .DeliveryRequired = YesNoType.No}
+        typOrder.CustomerOrderLines.Add(New cls_CustomerOrderLine With {.LineNumber = "1", .ProductID = _lProductID, .QtyOrdered = 5, .SOHQuantity = 5})
+        typOrder.CustomerOrderLines.Add(New cls_CustomerOrderLine With {.LineNumber = "2", .ProductID = _lProductID, .QtyOrdered = 3, .SOHQuantity = 3})
+        With gtypConnection.dbcConnector
+            Assert.True(.BeginTransaction())
+            Assert.True(.ExecTransaction(DBStructure.clsCustomerOrder.GetSQL_Insert_CustomerOrder(typOrder, gtypConnection)), Why())
+            typOrder.ID = .Identity
+            Assert.True(DBStructure.clsCustomerOrder.UpdateCustomerOrder(typOrder, False, False, gtypConnection, Nothing, True), Why())
+            Assert.True(.CommitTransaction())
+
+            ' Picked on a handheld from the two bins into the despatch bin, then despatched, each by the server's queue.
+            Assert.True(.ExecSQL("INSERT INTO [ServerCustomerOrderPick] ([CustomerOrderID], [DispatchBinID], [Notes]) VALUES (@ID, @DespatchBinID, '')", New Hashtable From {{"@ID", typOrder.ID}, {"@DespatchBinID", lDespatchBin}}))
+            For Each typPick In {(typOrder.CustomerOrderLines(0), _lBinID), (typOrder.CustomerOrderLines(1), lBin2)}
+                Assert.True(.ExecSQL("INSERT INTO [ServerCustomerOrderPickBatches] ([CustomerOrderID], [CustomerOrderLineID], [ProductID], [SerialBatch], [BinLocationID], [StockBinLocationID], " &
+                                     "[QtyOrdered], [QtyPicked], [QtyShipped], [PickedFlag], [ScannedFlag], [PickUOMPickedQty], [PickUOMShippedQty]) VALUES (@ID, @LineID, @ProductID, '', @BinID, @BinID, @Qty, @Qty, @Qty, 1, 1, @Qty, @Qty)",
+                                     New Hashtable From {{"@ID", typOrder.ID}, {"@LineID", typPick.Item1.ID}, {"@ProductID", _lProductID}, {"@BinID", typPick.Item2}, {"@Qty", typPick.Item1.QtyOrdered}}))
+            Next
+            For Each eAction As eServerQueueAction In {eServerQueueAction.Pick, eServerQueueAction.Despatch}
+                Assert.True(.ExecSQL("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [UserID]) VALUES (@Type, @ID, @Action, GETDATE(), @UserID)",
+                                     New Hashtable From {{"@Type", CInt(eServerQueueReferenceType.CustomerOrder)}, {"@ID", typOrder.ID}, {"@Action", CInt(eAction)}, {"@UserID", gchlHandler.UserID}}))
+                DBStructure.clsServerQueue.ProcessQueue(gtypConnection, Nothing, True)
+                Assert.Equal(0L, CLng(Scalar("SELECT COUNT(*) FROM [ServerQueue]")))
+            Next
+        End With
+        Assert.Equal({1D, 1D, 0D}, {BinStock(_lBinID), BinStock(lBin2), BinStock(lDespatchBin)})
+        Assert.Equal("", gchlHandler.GetMessageHistory())
+    End Sub
+
+    <Fact>
+    Public Sub ACustomerOrderIsNotRepricedWithoutAWarehousePricingCode_AndSaysWhy()
+        Dim typOrder As New cls_CustomerOrder With {.OrderNo = "CO2", .CustomerID = _lDebtorID, .PrincipalID = _lPrincipalID, .WarehouseID = _lWarehouseID, .OrderDate = Today}
+        Assert.False(New DBStructure.CustomerOrder(gtypConnection).Calculate(typOrder))
+        Assert.Contains("no warehouse pricing code SR", gchlHandler.GetMessageHistory())
+    End Sub
+
+    <Fact>
+    Public Sub AnAllocatedCustomerOrderIsCancelledAndItsStockFreed()
+        Assert.True(Adjust(10))
+        Dim typOrder As New cls_CustomerOrder With {.OrderNo = "CO3", .CustomerID = _lDebtorID, .PrincipalID = _lPrincipalID, .WarehouseID = _lWarehouseID,
+            .OrderDate = Today, .DeliveryDate = Today, .DateEntered = Now, .LastUpdated = Now, .DeliveryRequired = YesNoType.No,
+            .OperationalStatusID = DBStructure.clsCustomerOrderPhysicalStatusVariables.GetStatusID(eCustOrdPhysicalStatus.Allocated, gtypConnection),
+            .FinancialStatusID = DBStructure.clsParamVar.GetID(gtypConnection, "CUSTOMER_ORDER_FINANCIAL_STATUS", eCustOrdFinancialStatus.Entered, ReturnTypes.NumField1, False)}
+        typOrder.CustomerOrderLines.Add(New cls_CustomerOrderLine With {.LineNumber = "1", .ProductID = _lProductID, .QtyOrdered = 4, .SOHQuantity = 4, .QtyShipped = 4})
+        ' Saved and allocated: four of the bin's stock committed and reserved for it.
+        With gtypConnection.dbcConnector
+            Assert.True(.BeginTransaction())
+            Assert.True(.ExecTransaction(DBStructure.clsCustomerOrder.GetSQL_Insert_CustomerOrder(typOrder, gtypConnection)), Why())
+            typOrder.ID = .Identity
+            Assert.True(DBStructure.clsCustomerOrder.UpdateCustomerOrder(typOrder, False, False, gtypConnection, Nothing, True), Why())
+            Assert.True(DBStructure.clsCustomerOrderBatchDetail.SaveCustomerOrderBatchDetais(New List(Of cls_CustomerOrderBatchDetail) From {New cls_CustomerOrderBatchDetail With {
+                .CustomerOrderID = typOrder.ID, .CustomerOrderLineID = typOrder.CustomerOrderLines(0).ID, .ProductID = _lProductID,
+                .ProdWHBatchBinID = CLng(Scalar("SELECT [ID] FROM [WMS_ProdWHBatchBin]")), .SerialBatchID = CLng(Scalar("SELECT [ID] FROM [WMS_ProdWHBatch]")),
+                .QtyOrdered = 4, .SOHQtyOrdered = 4, .QtyShipped = 4, .SOHQtyShipped = 4}}, gtypConnection), Why())
+            Assert.True(.ExecTransaction(DBStructure.clsCustomerOrderLine.GetSQL_ReApplyCommittments(typOrder.ID, gtypConnection, True, False, 0)), Why())
+            Assert.True(.CommitTransaction())
+        End With
+        Assert.Equal({4D, 4D}, {CDec(Scalar("SELECT [ReservedQty] FROM [WMS_ProdWHBatchBin]")), CDec(Scalar("SELECT [CommittedQty] FROM [WMS_ProdWHBatch]"))})
+
+        ' Cancelled: the order shows it and its stock is free again.
+        Assert.True(DBStructure.clsCustomerOrder.CancelCustomerOrder(typOrder.ID, gtypConnection), Why())
+        Assert.Equal(DBStructure.clsCustomerOrderPhysicalStatusVariables.GetStatusID(eCustOrdPhysicalStatus.Cancelled, gtypConnection),
+                     DBStructure.clsCustomerOrder.GetCustomerOrder(typOrder.ID, gtypConnection).OperationalStatusID)
+        Assert.Equal({0D, 0D}, {CDec(Scalar("SELECT [ReservedQty] FROM [WMS_ProdWHBatchBin]")), CDec(Scalar("SELECT [CommittedQty] FROM [WMS_ProdWHBatch]"))})
+        Assert.Equal({10D, 10D, 10D}, Stock())
+    End Sub
+
+    <Fact>
+    Public Sub APutAwayOfTheReceiptBinIsFilledWithItsStockAndSuggestedBins()
+        Assert.True(Adjust(15))
+        Dim lBin2 As Long = NewBin("A-02")
+        Dim typPutAway As New cls_WMS_PutAway With {.PutAwayDate = Today, .WarehouseID = _lWarehouseID, .BinLocationID = _lBinID, .PrincipalID = _lPrincipalID, .SystemType = e_SystemType.WMS}
+        Assert.True(DBStructure.clsPutAway.PopulateSuggestedBins(typPutAway, gtypConnection), Why())
+        Assert.Equal("BOLT:15", String.Join(";", typPutAway.Lines.Select(Function(typLine) CStr(Scalar("SELECT [Code] FROM [Product] WHERE [ID] = " & typLine.ProductID)) & ":" & typLine.StockQty)))
+        ' All of it to the other bin, the only one it can go to.
+        Assert.Equal(lBin2 & ":15", String.Join(";", typPutAway.BatchBins.Select(Function(typBin) typBin.BinLocationID & ":" & typBin.PickedQty)))
+        Assert.Equal("", gchlHandler.GetMessageHistory())
     End Sub
 
 End Class
