@@ -249,6 +249,17 @@ Public Class LANTAVIA_DX_Textbox_Advanced
         LookupCode(True)
     End Sub
 
+    Protected Overrides Sub OnTextChanged(ByVal e As EventArgs)
+        MyBase.OnTextChanged(e)
+        ' A box whose text is cleared (by the user or by its screen) holds no record any more.
+        If If(Me.Text, "") = "" AndAlso _typLookup.ID <> 0 AndAlso _typLookup.Code <> "" Then
+            _typLookup.Clear()
+            _sLookedUpText = ""
+            UpdateTooltips()
+            RaiseEvent ID_Changed(Me, EventArgs.Empty)
+        End If
+    End Sub
+
     Protected Overrides Sub OnValidated(ByVal e As EventArgs)
         MyBase.OnValidated(e)
         If Not SuppressLookup AndAlso Not IsSelectOnly() AndAlso If(Me.Text, "") <> _sLookedUpText Then LookupCode(False)

@@ -221,9 +221,10 @@ Public Class SecurityJobTests
         Ctl(frmGroup, "btnRemoveFunctGroup").PerformClick()
         Ctl(frmGroup, "btnSave").PerformClick()
         Assert.Equal("", gchlHandler.GetMessageHistory())
-        frmGroup.Close()
 
-        frmGroup = EditFromListing(Of BrataTec.frmUserGroup)("mnuusergroup_listing", "UG_CLERKS")
+        ' The saved screen is cleared for the next group; the same one is picked again.
+        Assert.Equal("", Ctl(frmGroup, "txtGroupName").Text)
+        AddFromPickList(Of BrataTec.frmUserGroup_ListBox)(frmGroup, "btnBrowseUserGroup", "UG_CLERKS")
         Assert.Equal("Clerks and typists", Ctl(frmGroup, "txtDescription").Text)
         Assert.Equal({"FG_STOCK"}, TreeShown(Ctl(frmGroup, "tlFunctionGroup")))
         Assert.Equal({"clerk1", "clerk2"}, TreeShown(Ctl(frmGroup, "tlMembers")).OrderBy(Function(s) s))
