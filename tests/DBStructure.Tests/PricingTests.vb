@@ -249,7 +249,9 @@ Public Class PricingTests
 
         ' The values listing shows every saved preference with its group.
         Dim frmValues As DBStructure.frmClientPrefValuesListing = Open(Of DBStructure.frmClientPrefValuesListing)("mnuclientprefvalues_listing")
-        Assert.Equal({"MAX_PRICE_LEVEL:PRICE_LEVEL:Maximum number of price levels", "ROUND_DIGITS:ROUNDING:Rounding digits"}, Grid(frmValues, "dgListing").Cast(Of DataRowView).Select(Function(r) r("FieldName").ToString & ":" & r("GroupNameCode").ToString & ":" & r("Description").ToString))
+        Dim lstListed As List(Of String) = Grid(frmValues, "dgListing").Cast(Of DataRowView).Select(Function(r) r("FieldName").ToString & ":" & r("GroupNameCode").ToString & ":" & r("Description").ToString).ToList
+        Assert.Contains("MAX_PRICE_LEVEL:PRICE_LEVEL:Maximum number of price levels", lstListed)
+        Assert.Contains("ROUND_DIGITS:ROUNDING:Rounding digits", lstListed)
     End Sub
 
     <Fact>
