@@ -10,13 +10,7 @@ Public Class ClientTests
     Private ReadOnly _sFolder As String = AppDomain.CurrentDomain.BaseDirectory
 
     Public Sub New()
-        Environment.CurrentDirectory = _sFolder
-        File.Delete(Path.Combine(_sFolder, "ClientTest.sqlite"))
-        Dim typServerInfo As New IniFile.cls_ServerInfo
-        typServerInfo.Databases.Add(New IniFile.cls_Database With {.ClientIPAddress = "127.0.0.1", .DatabaseName = "ClientTest"})
-        Assert.True(New IniFile.Processor(New CentralHandlerLibrary.Handler("Test", True, 0, False, "", "")).WriteIniFile(typServerInfo))
-        Assert.True(Mod_Start.Initialise())
-        gchlHandler.SuppressMessages = True
+        StartWithNewDatabase("ClientTest", ".sqlite")
     End Sub
 
     <Fact>
@@ -83,18 +77,6 @@ Public Class ClientTests
         Assert.True(New CommonLibrary.Encryption("CommonLibrary.Encryption").HashText(sHash))
         Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [User] ([Username], [Active], [PasswordHash], [RestrictWarehouses]) VALUES (@Username, @Active, @Hash, 0)",
                                                         New Hashtable From {{"@Username", sUsername}, {"@Active", iActive}, {"@Hash", sHash}}))
-    End Sub
-
-    ''' <summary>Runs acnForm once on the first shown form of type T (a modal dialog the code under test opens).</summary>
-    Private Shared Sub WhenShown(Of T As Form)(ByVal acnForm As Action(Of T))
-        Dim hndIdle As EventHandler = Nothing
-        hndIdle = Sub()
-                      Dim frmShown As T = Application.OpenForms.OfType(Of T).FirstOrDefault(Function(frm) frm.Visible)
-                      If frmShown Is Nothing Then Exit Sub
-                      RemoveHandler Application.Idle, hndIdle
-                      acnForm(frmShown)
-                  End Sub
-        AddHandler Application.Idle, hndIdle
     End Sub
 
     <Fact>

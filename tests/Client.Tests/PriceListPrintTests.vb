@@ -6,28 +6,8 @@ Imports Client
 ''' </summary>
 Public Class PriceListPrintTests
 
-    Private ReadOnly _sFolder As String = AppDomain.CurrentDomain.BaseDirectory
-
     Public Sub New()
-        Environment.CurrentDirectory = _sFolder
-        File.Delete(Path.Combine(_sFolder, "ClientTest.sqlite"))
-        Dim typServerInfo As New IniFile.cls_ServerInfo
-        typServerInfo.Databases.Add(New IniFile.cls_Database With {.ClientIPAddress = "127.0.0.1", .DatabaseName = "ClientTest"})
-        Assert.True(New IniFile.Processor(New CentralHandlerLibrary.Handler("Test", True, 0, False, "", "")).WriteIniFile(typServerInfo))
-        Assert.True(Mod_Start.Initialise())
-        gchlHandler.SuppressMessages = True
-    End Sub
-
-    ''' <summary>Runs acnForm once on the first visible form named sName (a modal dialog the code under test opens).</summary>
-    Private Shared Sub WhenShown(ByVal sName As String, ByVal acnForm As Action(Of Form))
-        Dim hndIdle As EventHandler = Nothing
-        hndIdle = Sub()
-                      Dim frmShown As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(frm) frm.Visible AndAlso frm.Name = sName)
-                      If frmShown Is Nothing Then Exit Sub
-                      RemoveHandler Application.Idle, hndIdle
-                      acnForm(frmShown)
-                  End Sub
-        AddHandler Application.Idle, hndIdle
+        StartWithNewDatabase("ClientTest", ".sqlite")
     End Sub
 
     <Fact>
@@ -49,17 +29,17 @@ Public Class PriceListPrintTests
             gchlHandler.ApplicationObject = frmMain
             frmMain.Show()
             ' The customer is typed and looked up as leaving the box does, then Print; the preview exports and is closed.
-            WhenShown("frmCustomerPriceListPrinting", Sub(frmShown)
+            WhenShown(Of Form)(Sub(frmShown)
                                                           Dim txtCustomer As LANTAVIA_DX_Controls.LANTAVIA_DX_Textbox_Advanced = frmShown.Controls.Find("txtCustomer", True).Single
                                                           txtCustomer.Text = "CUST02"
                                                           txtCustomer.LookupCode(False)
                                                           CType(frmShown.Controls.Find("btnPrint", True).Single, Button).PerformClick()
-                                                      End Sub)
-            WhenShown("frmPrintPreview", Sub(frmShown)
+                                                      End Sub, "frmCustomerPriceListPrinting")
+            WhenShown(Of Form)(Sub(frmShown)
                                              frmShown.Controls.OfType(Of ToolStrip).Single(Function(tls) tls.Name = "tlsPreview").Items("btnExport").PerformClick()
                                              sStatus = frmShown.Controls.OfType(Of StatusStrip).Single.Items("lblStatus").Text
                                              frmShown.Close()
-                                         End Sub)
+                                         End Sub, "frmPrintPreview")
             Dim lstScreens As ListBox = frmMain.Controls.OfType(Of ListBox).Single
             lstScreens.SelectedIndex = lstScreens.Items.Cast(Of Object).Select(Function(oItem) lstScreens.GetItemText(oItem)).ToList.IndexOf("Customer Rate Printing")
             frmMain.OpenScreen()

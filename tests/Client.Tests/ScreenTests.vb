@@ -9,23 +9,13 @@ Imports LANTAVIA.Enums
 Public Class ScreenTests
     Implements IDisposable
 
-    Private ReadOnly _sFolder As String = AppDomain.CurrentDomain.BaseDirectory
     Private ReadOnly _frmMain As frmMenu
 
     Private Shared _iTest As Integer
 
     Public Sub New()
-        Environment.CurrentDirectory = _sFolder
         _iTest += 1
-        Dim sDatabase As String = "ScreenTest" & _iTest
-        For Each sFile As String In {".sqlite", ".sqlite-wal", ".sqlite-shm"}
-            File.Delete(Path.Combine(_sFolder, sDatabase & sFile))
-        Next
-        Dim typServerInfo As New IniFile.cls_ServerInfo
-        typServerInfo.Databases.Add(New IniFile.cls_Database With {.ClientIPAddress = "127.0.0.1", .DatabaseName = sDatabase})
-        Assert.True(New IniFile.Processor(New CentralHandlerLibrary.Handler("Test", True, 0, False, "", "")).WriteIniFile(typServerInfo))
-        Assert.True(Mod_Start.Initialise())
-        gchlHandler.SuppressMessages = True
+        StartWithNewDatabase("ScreenTest" & _iTest, ".sqlite", ".sqlite-wal", ".sqlite-shm")
         Assert.True(gsecSecurity.Login("admin", "admin", False))
         _frmMain = New frmMenu
         gchlHandler.ApplicationObject = _frmMain
