@@ -15,12 +15,9 @@ Public Class MessagingServerTests
     Private Const cSmtpPort As Integer = 5183
     Private Const cSmsPort As Integer = 5190
 
-    ''' <summary>The server's settings (ServerTests.Prepare), then the client's start on them, logged in.</summary>
+    ''' <summary>The server's settings, then the client's start on them, logged in.</summary>
     Public Sub New()
-        ServerTests.Prepare()
-        Assert.True(Client.Mod_Start.Initialise())
-        Client.Mod_Start.gchlHandler.SuppressMessages = True
-        Assert.True(Client.Mod_Start.gsecSecurity.Login("admin", "admin", False))
+        ServerTests.StartClient(True)
     End Sub
 
     Private Shared ReadOnly Property Connector As DBConnector.SQLServer
@@ -66,8 +63,8 @@ Public Class MessagingServerTests
             Assert.Contains("RCPT TO:<north@stores.example>", tskMail.Result)
             Assert.Contains("RCPT TO:<south@stores.example>", tskMail.Result)
             Assert.Contains("Subject: Reminder for South Stores", tskMail.Result)
-            Dim sHeaders As String = "SELECT [EmailLogHeader].[StatusID] FROM [EmailLogHeader] INNER JOIN [EmailLogLines] ON [EmailLogLines].[HeaderID] = [EmailLogHeader].[ID] WHERE [EmailLogLines].[NumField1] = " & lTemplateID
-            Assert.True(ServerTests.WaitFor(Function() Connector.GetDataSet(sHeaders).Tables(0).Rows.Cast(Of DataRow).Count(Function(r) CLng(r(0)) = ParamID("EMAILLOG_STATUS", EnumEmailLogStatus.Complete)) = 2))
+            Dim sHeaders As String = "SELECT [EmailLogHeader].[StatusID] FROM [EmailLogHeader] INNER JOIN [EmailLogLines] ON [EmailLogLines].[HeaderID] = [EmailLogHeader].[ID] WHERE [EmailLogLines].[NumField1] = @Template"
+            Assert.True(ServerTests.WaitFor(Function() Connector.GetDataSet(sHeaders, "Table", New Hashtable From {{"@Template", lTemplateID}}).Tables(0).Rows.Cast(Of DataRow).Count(Function(r) CLng(r(0)) = ParamID("EMAILLOG_STATUS", EnumEmailLogStatus.Complete)) = 2))
         Finally
             tcpListener.Stop()
         End Try
@@ -111,12 +108,13 @@ Public Class MessagingServerTests
             Assert.Equal({"61412 009101", "61412 009102"}, typProvider.Messages.Select(Function(m) m.DestinationNumber).OrderBy(Function(s) s))
             Assert.All(typProvider.Messages, Sub(m) Assert.Equal("Manifest MSMS1 is on its way to you.", m.Content))
             Assert.Equal("lantavia", typProvider.Messages(0).UserName)
-            Dim sLines As String = "SELECT [SMSLogLine].[StatusID], [ExternalMessageID] FROM [SMSLogLine] INNER JOIN [SMSLog] ON [SMSLog].[ID] = [SMSLogLine].[SMSLogID] WHERE [SMSLog].[DocumentID] = " & lManifestID
-            Assert.True(ServerTests.WaitFor(Function() Connector.GetDataSet(sLines).Tables(0).Rows.Cast(Of DataRow).Count(Function(r) CLng(r(0)) = ParamID("EMAILLOGDETAIL_STATUS", EnumEmailLogDetailStatus.Send_Successful)) = 2))
+            Dim sLines As String = "SELECT [SMSLogLine].[StatusID], [ExternalMessageID] FROM [SMSLogLine] INNER JOIN [SMSLog] ON [SMSLog].[ID] = [SMSLogLine].[SMSLogID] WHERE [SMSLog].[DocumentID] = @Manifest"
+            Dim htManifest As New Hashtable From {{"@Manifest", lManifestID}}
+            Assert.True(ServerTests.WaitFor(Function() Connector.GetDataSet(sLines, "Table", htManifest).Tables(0).Rows.Cast(Of DataRow).Count(Function(r) CLng(r(0)) = ParamID("EMAILLOGDETAIL_STATUS", EnumEmailLogDetailStatus.Send_Successful)) = 2))
             Assert.Equal(typProvider.Messages.Select(Function(m) m.MessageID).OrderBy(Function(s) s),
-                         Connector.GetDataSet(sLines).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r(1).ToString).OrderBy(Function(s) s))
+                         Connector.GetDataSet(sLines, "Table", htManifest).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r(1).ToString).OrderBy(Function(s) s))
             ' The manifest's lines are marked notified (MANIFEST_SMS_STATUS 1).
-            Assert.True(ServerTests.WaitFor(Function() Connector.GetDataSet("SELECT [SMSStatusID] FROM [TMS_ManifestLine] WHERE [ManifestID] = " & lManifestID).Tables(0).Rows.Cast(Of DataRow).
+            Assert.True(ServerTests.WaitFor(Function() Connector.GetDataSet("SELECT [SMSStatusID] FROM [TMS_ManifestLine] WHERE [ManifestID] = @Manifest", "Table", htManifest).Tables(0).Rows.Cast(Of DataRow).
                                                       Count(Function(r) CLng(r(0)) = ParamID("MANIFEST_SMS_STATUS", EnumManifestSmsStatus.ManifestNotifySent)) = 2))
         End Using
     End Sub

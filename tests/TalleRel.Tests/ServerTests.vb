@@ -27,6 +27,14 @@ Public Class ServerTests
         Prepare()
     End Sub
 
+    ''' <summary>The server's settings (Prepare), then the client's start on them; bLogIn: the seed user logged in.</summary>
+    Friend Shared Sub StartClient(ByVal bLogIn As Boolean)
+        Prepare()
+        Assert.True(Client.Mod_Start.Initialise())
+        Client.Mod_Start.gchlHandler.SuppressMessages = True
+        If bLogIn Then Assert.True(Client.Mod_Start.gsecSecurity.Login("admin", "admin", False))
+    End Sub
+
     Friend Shared Sub Prepare()
         If _bPrepared Then Return
         Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
@@ -40,7 +48,8 @@ Public Class ServerTests
         ' The e-mail settings, read once and kept: live mode and this machine's SMTP port (the line statuses are in the seed).
         Dim dbcMain As DBConnector.SQLServer = MainDatabase()
         Assert.True(dbcMain.ExecSQL("INSERT INTO [Param] ([Param], [Code], [TextField1]) VALUES ('SYS_PREFERENCES', 'LIVE_MODE', '1') " &
-                                    "INSERT INTO [Param] ([Param], [Code], [Description], [TextField1], [NumField1], [NumField2], [NumField6]) VALUES ('EMAIL_SETUP', 'SMTP', 'server@example.com', '127.0.0.1', 1, " & cSmtpPort & ", 1)"))
+                                    "INSERT INTO [Param] ([Param], [Code], [Description], [TextField1], [NumField1], [NumField2], [NumField6]) VALUES ('EMAIL_SETUP', 'SMTP', 'server@example.com', '127.0.0.1', 1, @Port, 1)",
+                                    New Hashtable From {{"@Port", cSmtpPort}}))
         dbcMain.CloseDatabase()
         _bPrepared = True
     End Sub
@@ -51,9 +60,9 @@ Public Class ServerTests
         Return dbcMain
     End Function
 
-    Friend Shared Function RowCount(ByVal sSQL As String) As Integer
+    Friend Shared Function RowCount(ByVal sSQL As String, Optional ByVal htParameters As Hashtable = Nothing) As Integer
         Dim dbcMain As DBConnector.SQLServer = MainDatabase()
-        Dim iCount As Integer = dbcMain.GetDataSet(sSQL).Tables(0).Rows.Count
+        Dim iCount As Integer = dbcMain.GetDataSet(sSQL, "Table", htParameters).Tables(0).Rows.Count
         dbcMain.CloseDatabase()
         Return iCount
     End Function
@@ -123,8 +132,7 @@ Public Class ServerTests
         svcServer.StartAsServiceManagerDoes()
         Try
             ' The client's start on the same Server.dat gives the web host's address and the database's code.
-            Assert.True(Client.Mod_Start.Initialise())
-            Client.Mod_Start.gchlHandler.SuppressMessages = True
+            StartClient(False)
             Dim typDocument As New cls_DocumentStorage With {.Description = "Invoice 42", .Filename = "Invoice 42.pdf", ._FileContent = {37, 80, 68, 70}, ._FileContent_Changed = True}
             Assert.True(DBStructure.clsDocumentStorage.InsertDocumentStorage(typDocument, Client.Mod_Start.gtypConnection))
             Assert.True(File.Exists(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "DocumentStorage", "MAIN", CStr(typDocument.ID), "Invoice 42.pdf")))
@@ -242,9 +250,11 @@ Public Class ServerTests
         Dim dbcMain As DBConnector.SQLServer = MainDatabase()
         Assert.True(dbcMain.ExecSQL("INSERT INTO [EmailLogHeader] ([RunningNo]) VALUES ('T1')"))
         Dim lHeaderID As Long = CLng(dbcMain.GetDataSet("SELECT MAX([ID]) FROM [EmailLogHeader]").Tables(0).Rows(0)(0))
-        Assert.True(dbcMain.ExecSQL("INSERT INTO [EmailLogLines] ([HeaderID], [Subject], [Emailbody], [StatusID], [GroupStatusID]) VALUES (" & lHeaderID & ", 'Invoice 42', 'Please find it attached.', " & StatusID(EnumEmailLogDetailStatus.Waiting) & ", " & StatusID(EnumEmailLogDetailStatus.Waiting) & ")"))
+        Assert.True(dbcMain.ExecSQL("INSERT INTO [EmailLogLines] ([HeaderID], [Subject], [Emailbody], [StatusID], [GroupStatusID]) VALUES (@Header, 'Invoice 42', 'Please find it attached.', @Waiting, @Waiting)",
+                                    New Hashtable From {{"@Header", lHeaderID}, {"@Waiting", StatusID(EnumEmailLogDetailStatus.Waiting)}}))
         Dim lLineID As Long = CLng(dbcMain.GetDataSet("SELECT MAX([ID]) FROM [EmailLogLines]").Tables(0).Rows(0)(0))
-        Assert.True(dbcMain.ExecSQL("INSERT INTO [EmailLogLineAddress] ([EmailLogLineID], [EmailAddress], [StatusID]) VALUES (" & lLineID & ", 'customer@example.com', " & StatusID(EnumEmailLogDetailStatus.Waiting) & ")"))
+        Assert.True(dbcMain.ExecSQL("INSERT INTO [EmailLogLineAddress] ([EmailLogLineID], [EmailAddress], [StatusID]) VALUES (@Line, 'customer@example.com', @Waiting)",
+                                    New Hashtable From {{"@Line", lLineID}, {"@Waiting", StatusID(EnumEmailLogDetailStatus.Waiting)}}))
         dbcMain.CloseDatabase()
 
         Dim tcpListener As New TcpListener(IPAddress.Loopback, cSmtpPort)
@@ -256,7 +266,8 @@ Public Class ServerTests
             Assert.True(tskMail.Wait(30000))
             Assert.Contains("RCPT TO:<customer@example.com>", tskMail.Result)
             Assert.Contains("Subject: Invoice 42", tskMail.Result)
-            Assert.True(WaitFor(Function() RowCount("SELECT * FROM [EmailLogLines] WHERE [ID] = " & lLineID & " AND [StatusID] = " & StatusID(EnumEmailLogDetailStatus.Completed)) = 1))
+            Assert.True(WaitFor(Function() RowCount("SELECT * FROM [EmailLogLines] WHERE [ID] = @Line AND [StatusID] = @Completed",
+                                                    New Hashtable From {{"@Line", lLineID}, {"@Completed", StatusID(EnumEmailLogDetailStatus.Completed)}}) = 1))
         Finally
             tcpListener.Stop()
         End Try

@@ -18,10 +18,7 @@ Public Class WarehouseQueueTests
 
     ''' <summary>The client started and its user logged in; a warehouse of its own (each test one) with its bins, a principal and a product.</summary>
     Public Sub New()
-        ServerTests.Prepare()
-        Assert.True(Client.Mod_Start.Initialise())
-        Client.Mod_Start.gchlHandler.SuppressMessages = True
-        Assert.True(Client.Mod_Start.gsecSecurity.Login("admin", "admin", False))
+        ServerTests.StartClient(True)
         _typConnection = Client.Mod_Start.gtypConnection
         _iWarehouse += 1
 
@@ -70,11 +67,12 @@ Public Class WarehouseQueueTests
         Exec("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [UserID]) VALUES (@Type, @ID, @Action, GETDATE(), @UserID)",
              New Hashtable From {{"@Type", CInt(eType)}, {"@ID", lReferenceID}, {"@Action", CInt(eAction)}, {"@UserID", Client.Mod_Start.gchlHandler.UserID}})
         Assert.True(New clsServer().ProcessTalleRelTasks())
-        Dim sEntry As String = "SELECT * FROM [ServerQueue] WHERE [ReferenceTypeEnum] = " & CInt(eType) & " AND [ReferenceID] = " & lReferenceID
-        Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount(sEntry) = 0 OrElse ServerTests.RowCount(sEntry & " AND [NumberAttempts] > 0") > 0))
+        Dim sEntry As String = "SELECT * FROM [ServerQueue] WHERE [ReferenceTypeEnum] = @Type AND [ReferenceID] = @ID"
+        Dim htEntry As New Hashtable From {{"@Type", CInt(eType)}, {"@ID", lReferenceID}}
+        Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount(sEntry, htEntry) = 0 OrElse ServerTests.RowCount(sEntry & " AND [NumberAttempts] > 0", htEntry) > 0))
         ' An entry left (its error kept) goes, so that the other server tests find the queue empty.
-        Dim dtEntry As DataTable = _typConnection.dbcConnector.GetDataSet(sEntry).Tables(0)
-        Exec("DELETE FROM [ServerQueue] WHERE [ReferenceTypeEnum] = @Type AND [ReferenceID] = @ID", New Hashtable From {{"@Type", CInt(eType)}, {"@ID", lReferenceID}})
+        Dim dtEntry As DataTable = _typConnection.dbcConnector.GetDataSet(sEntry, "Table", htEntry).Tables(0)
+        Exec("DELETE FROM [ServerQueue] WHERE [ReferenceTypeEnum] = @Type AND [ReferenceID] = @ID", htEntry)
         Assert.True(dtEntry.Rows.Count = 0, String.Concat(dtEntry.Rows.Cast(Of DataRow).Select(Function(row) row("LastError").ToString)))
     End Sub
 
