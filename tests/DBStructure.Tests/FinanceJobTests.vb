@@ -133,7 +133,7 @@ Public Class FinanceJobTests
         dtbInvoices.Columns.Add("ID", GetType(Long))
         dtbInvoices.Rows.Add(typInvoice.ID)
         Assert.True(DBStructure.clsInvoiceUpdate.GenerateInvoiceUpdate(dtbInvoices, New ProgressBar, New Label, gtypConnection, False), gchlHandler.GetMessageHistory())
-        Assert.Equal(330D, CDec(gtypConnection.dbcConnector.GetDataSet("SELECT [CurrentBalance] FROM [Debtor] WHERE [ID] = " & lDebtorID).Tables(0).Rows(0)(0)))
+        Assert.Equal(330D, CDec(Scalar("SELECT [CurrentBalance] FROM [Debtor] WHERE [ID] = @ID", New Hashtable From {{"@ID", lDebtorID}})))
     End Sub
 
     <Fact>
@@ -186,7 +186,7 @@ Public Class FinanceJobTests
         Assert.True(DBStructure.clsCreditorInvoiceUpdate.ValidateVariables(typVariables, gtypConnection), gchlHandler.GetMessageHistory())
         Assert.True(New DBStructure.clsCreditorInvoiceUpdate(gtypConnection).UpdateInvoice(typVariables, typInvoice.ID, False, gtypConnection, New ProgressBar, True), gchlHandler.GetMessageHistory())
         With gtypConnection.dbcConnector
-            Assert.Equal(220D, CDec(.GetDataSet("SELECT [CurrentBalance] FROM [Creditor] WHERE [ID] = " & lCreditorID).Tables(0).Rows(0)(0)))
+            Assert.Equal(220D, CDec(Scalar("SELECT [CurrentBalance] FROM [Creditor] WHERE [ID] = @ID", New Hashtable From {{"@ID", lCreditorID}})))
             Assert.Equal("1|" & lG11ID & "|200|20", String.Join("|", .GetDataSet("SELECT [BASPeriodID], [BASCategoryID], [NetAmount], [GSTAmount] FROM [FMS_BAS_Detail]").Tables(0).Rows.Cast(Of DataRow).Single().ItemArray.Select(Function(o) CDec(o))))
         End With
     End Sub
@@ -202,7 +202,7 @@ Public Class FinanceJobTests
 
         typReceipt = DBStructure.clsCashReceipt.GetCashReceiptDetail(1, gtypConnection)
         Assert.Equal("CR00000001|110|1", typReceipt.ReceiptNo & "|" & typReceipt.TotalAmount & "|" & typReceipt.Details.Length)
-        Assert.Equal(-110D, CDec(gtypConnection.dbcConnector.GetDataSet("SELECT [CurrentBalance] FROM [Debtor] WHERE [ID] = " & lDebtorID).Tables(0).Rows(0)(0)))
+        Assert.Equal(-110D, CDec(Scalar("SELECT [CurrentBalance] FROM [Debtor] WHERE [ID] = @ID", New Hashtable From {{"@ID", lDebtorID}})))
     End Sub
 
     <Fact>
@@ -223,7 +223,7 @@ Public Class FinanceJobTests
         Assert.Equal("DJ00000001|2|1", typJournal.JournalNo & "|" & typJournal.GLPeriodID & "|" & typJournal.JournalUpdated)
         Assert.Equal(DBStructure.clsJournalStatus.JournalStatusID(eJournalStatus.Updated, gtypConnection), typJournal.StatusID)
         With gtypConnection.dbcConnector
-            Assert.Equal(-25.5D, CDec(.GetDataSet("SELECT [CurrentBalance] FROM [Debtor] WHERE [ID] = " & lDebtorID).Tables(0).Rows(0)(0)))
+            Assert.Equal(-25.5D, CDec(Scalar("SELECT [CurrentBalance] FROM [Debtor] WHERE [ID] = @ID", New Hashtable From {{"@ID", lDebtorID}})))
             Assert.Equal(-25.5D, CDec(.GetDataSet("SELECT [TransactionAmount] FROM [FMS_DebtorTransaction]").Tables(0).Rows.Cast(Of DataRow).Single()(0)))
         End With
     End Sub
@@ -305,11 +305,6 @@ Public Class FinanceJobTests
         Assert.Contains("the BAS document types and the BAS categories G14 and G18 are not set up", gchlHandler.GetMessageHistory())
     End Sub
 
-    ''' <summary>The rows of sSQL, each as its values joined by "|".</summary>
-    Private Shared Function ReadLines(ByVal sSQL As String) As String()
-        Return gtypConnection.dbcConnector.GetDataSet(sSQL).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray.Select(Function(o) If(TypeOf o Is String, o, CStr(CDec(o)))))).ToArray
-    End Function
-
     ''' <summary>A creditor on 30-day trading terms, as a user enters one.</summary>
     Private Shared Function AddCreditor(ByVal sCode As String, ByVal sName As String) As Long
         With gtypConnection.dbcConnector
@@ -335,15 +330,7 @@ Public Class FinanceJobTests
     ''' periods November and December 2026 (IDs 1 and 2) and GST at 10% as the default tax.
     ''' </summary>
     Private Shared Sub StartWithNewDatabase(ByVal sDatabaseName As String)
-        Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
-        For Each sFile As String In {".sqlite", ".sqlite-wal", ".sqlite-shm"}
-            File.Delete(Path.Combine(Environment.CurrentDirectory, sDatabaseName & sFile))
-        Next
-        Dim typServerInfo As New IniFile.cls_ServerInfo
-        typServerInfo.Databases.Add(New IniFile.cls_Database With {.ClientIPAddress = "127.0.0.1", .DatabaseName = sDatabaseName})
-        Assert.True(New IniFile.Processor(New CentralHandlerLibrary.Handler("Test", True, 0, False, "", "")).WriteIniFile(typServerInfo))
-        Assert.True(Mod_Start.Initialise())
-        gchlHandler.SuppressMessages = True
+        TestDatabase.StartWithNewDatabase(sDatabaseName)
 
         With gtypConnection.dbcConnector
             Assert.True(.ExecSQL("INSERT INTO [FMS_GL_Year] ([Code], [StartDate], [EndDate]) VALUES ('FY27', @Start, @End)",

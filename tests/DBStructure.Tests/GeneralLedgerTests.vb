@@ -8,15 +8,7 @@ Public Class GeneralLedgerTests
 
     <Fact>
     Public Sub CreditorInvoiceDistribution_LeavesOutTheClientsTradeCreditorLine_AndGivesNoQueryWithoutOne()
-        Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
-        For Each sFile As String In {".sqlite", ".sqlite-wal", ".sqlite-shm"}
-            File.Delete(Path.Combine(Environment.CurrentDirectory, "GeneralLedgerTest" & sFile))
-        Next
-        Dim typServerInfo As New IniFile.cls_ServerInfo
-        typServerInfo.Databases.Add(New IniFile.cls_Database With {.ClientIPAddress = "127.0.0.1", .DatabaseName = "GeneralLedgerTest"})
-        Assert.True(New IniFile.Processor(New CentralHandlerLibrary.Handler("Test", True, 0, False, "", "")).WriteIniFile(typServerInfo))
-        Assert.True(Mod_Start.Initialise())
-        gchlHandler.SuppressMessages = True
+        StartWithNewDatabase("GeneralLedgerTest")
 
         With gtypConnection.dbcConnector
             Assert.Equal("", DBStructure.clsCreditorInvoiceDistribution.GetSQL_FMS_CreditorInvoiceDist(1, gtypConnection, True))

@@ -12,15 +12,7 @@ Imports LANTAVIA.Enums
 Public Class ListLookupTests
 
     Private Shared Sub StartWithNewDatabase(ByVal sDatabaseName As String)
-        Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
-        For Each sFile As String In {".sqlite", ".sqlite-wal", ".sqlite-shm"}
-            File.Delete(Path.Combine(Environment.CurrentDirectory, sDatabaseName & sFile))
-        Next
-        Dim typServerInfo As New IniFile.cls_ServerInfo
-        typServerInfo.Databases.Add(New IniFile.cls_Database With {.ClientIPAddress = "127.0.0.1", .DatabaseName = sDatabaseName})
-        Assert.True(New IniFile.Processor(New CentralHandlerLibrary.Handler("Test", True, 0, False, "", "")).WriteIniFile(typServerInfo))
-        Assert.True(Mod_Start.Initialise())
-        gchlHandler.SuppressMessages = True
+        TestDatabase.StartWithNewDatabase(sDatabaseName)
         Assert.True(gsecSecurity.Login("admin", "admin", False))
         gchlHandler.GetMessageHistory()
     End Sub
@@ -55,15 +47,11 @@ Public Class ListLookupTests
     Public Sub JustEnteredCustomerOrder_IsCancelled()
         StartWithNewDatabase("ListLookupCancelTest")
         ' Ten in a bin; an order of four entered on it, its batch line committed and reserved there.
-        Dim lID As Func(Of String, Hashtable, Long) = Function(sSQL, htValues)
-                                                          Assert.True(gtypConnection.dbcConnector.ExecSQL(sSQL, htValues))
-                                                          Return gtypConnection.dbcConnector.Identity
-                                                      End Function
-        Dim lDebtorID As Long = lID("INSERT INTO [Debtor] ([DebtorNo], [DebtorName]) VALUES ('CUST1', 'Customer One')", Nothing)
-        Dim lPrincipalID As Long = lID("INSERT INTO [WMS_Principal] ([CustomerID]) VALUES (@DebtorID)", New Hashtable From {{"@DebtorID", lDebtorID}})
-        Dim lWarehouseID As Long = lID("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES ('WH1', 'WH1')", Nothing)
-        Dim lBinID As Long = lID("INSERT INTO [WMS_BinLocation] ([Code], [Description], [WarehouseID]) VALUES ('A-01', 'A-01', @WarehouseID)", New Hashtable From {{"@WarehouseID", lWarehouseID}})
-        Dim lProductID As Long = lID("INSERT INTO [Product] ([Code], [ShortDescription], [LongDescription]) VALUES ('BOLT', 'BOLT', 'BOLT')", Nothing)
+        Dim lDebtorID As Long = Insert("INSERT INTO [Debtor] ([DebtorNo], [DebtorName]) VALUES ('CUST1', 'Customer One')", Nothing)
+        Dim lPrincipalID As Long = Insert("INSERT INTO [WMS_Principal] ([CustomerID]) VALUES (@DebtorID)", New Hashtable From {{"@DebtorID", lDebtorID}})
+        Dim lWarehouseID As Long = Insert("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES ('WH1', 'WH1')", Nothing)
+        Dim lBinID As Long = Insert("INSERT INTO [WMS_BinLocation] ([Code], [Description], [WarehouseID]) VALUES ('A-01', 'A-01', @WarehouseID)", New Hashtable From {{"@WarehouseID", lWarehouseID}})
+        Dim lProductID As Long = Insert("INSERT INTO [Product] ([Code], [ShortDescription], [LongDescription]) VALUES ('BOLT', 'BOLT', 'BOLT')", Nothing)
         Assert.True(clsProductWarehouse.InsertWMS_ProdWH(gtypConnection, New cls_WMS_ProdWH With {.ProductID = lProductID, .WarehouseID = lWarehouseID, .PrincipalID = lPrincipalID, .Active = YesNoType.Yes}))
         Assert.True(clsStockAdjustment.SaveStockAdjustment({New cls_WMS_StockTransaction With {
             .PrincipalID = lPrincipalID, .WarehouseID = lWarehouseID, .ProductID = lProductID, .BinLocationID = lBinID, .Qty = 10, .TransactionQty = 10,

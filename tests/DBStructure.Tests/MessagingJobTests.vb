@@ -16,17 +16,9 @@ Public Class MessagingJobTests
     ''' in (the e-mail log's lists and number series come from the seed) and a debtor with two addresses.
     ''' </summary>
     Public Sub New()
-        Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
         _iTest += 1
         Dim sDatabase As String = "MessagingJobTest" & _iTest
-        For Each sFile As String In {".sqlite", ".sqlite-wal", ".sqlite-shm"}
-            File.Delete(Path.Combine(Environment.CurrentDirectory, sDatabase & sFile))
-        Next
-        Dim typServerInfo As New IniFile.cls_ServerInfo
-        typServerInfo.Databases.Add(New IniFile.cls_Database With {.ClientIPAddress = "127.0.0.1", .DatabaseName = sDatabase})
-        Assert.True(New IniFile.Processor(New CentralHandlerLibrary.Handler("Test", True, 0, False, "", "")).WriteIniFile(typServerInfo))
-        Assert.True(Mod_Start.Initialise())
-        gchlHandler.SuppressMessages = True
+        StartWithNewDatabase(sDatabase)
         Assert.True(gsecSecurity.Login("admin", "admin", False))
 
         With gtypConnection.dbcConnector
@@ -38,11 +30,6 @@ Public Class MessagingJobTests
             Next
         End With
     End Sub
-
-    Private Shared Function Scalar(ByVal sSQL As String, Optional ByVal htParameters As Hashtable = Nothing) As Object
-        Dim dtsData As DataSet = gtypConnection.dbcConnector.GetDataSet(sSQL, "Table", If(htParameters, New Hashtable))
-        Return dtsData.Tables(0).Rows(0)(0)
-    End Function
 
     Private Shared Function StatusID(ByVal eStatus As EnumEmailLogDetailStatus) As Long
         Return CLng(Scalar("SELECT [ID] FROM [Param] WHERE [Param] = 'EMAILLOGDETAIL_STATUS' AND [NumField1] = @Value", New Hashtable From {{"@Value", CInt(eStatus)}}))

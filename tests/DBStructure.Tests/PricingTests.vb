@@ -8,25 +8,16 @@ Imports LANTAVIA.Enums
 Public Class PricingTests
     Implements IDisposable
 
-    Private ReadOnly _sFolder As String = AppDomain.CurrentDomain.BaseDirectory
     Private ReadOnly _frmMain As frmMenu
 
     Private Shared _iTest As Integer
 
     Public Sub New()
-        Environment.CurrentDirectory = _sFolder
         ' A database of its own per test: 004 keeps client preferences cached by database name, and the
         ' stand-in's write-ahead log of a deleted database would be replayed into a new one of that name.
         _iTest += 1
         Dim sDatabase As String = "PricingTest" & _iTest
-        For Each sFile As String In {".sqlite", ".sqlite-wal", ".sqlite-shm"}
-            File.Delete(Path.Combine(_sFolder, sDatabase & sFile))
-        Next
-        Dim typServerInfo As New IniFile.cls_ServerInfo
-        typServerInfo.Databases.Add(New IniFile.cls_Database With {.ClientIPAddress = "127.0.0.1", .DatabaseName = sDatabase})
-        Assert.True(New IniFile.Processor(New CentralHandlerLibrary.Handler("Test", True, 0, False, "", "")).WriteIniFile(typServerInfo))
-        Assert.True(Mod_Start.Initialise())
-        gchlHandler.SuppressMessages = True
+        StartWithNewDatabase(sDatabase)
         Assert.True(gsecSecurity.Login("admin", "admin", False))
         _frmMain = New frmMenu
         gchlHandler.ApplicationObject = _frmMain
@@ -281,7 +272,7 @@ Public Class PricingTests
 
     <Fact>
     Public Sub Rounding_RefusesADigitWithoutDirection_SavesAndShowsTheRules()
-        Dim lUpID As Long = CLng(Rows("SELECT [ID] FROM [Param] WHERE [Param] = 'ROUNDING_DIRECTION' AND [NumField1] = " & CInt(enumRoundingDirection.Up))(0)(0))
+        Dim lUpID As Long = CLng(Scalar("SELECT [ID] FROM [Param] WHERE [Param] = 'ROUNDING_DIRECTION' AND [NumField1] = @Value", New Hashtable From {{"@Value", CInt(enumRoundingDirection.Up)}}))
         Dim frmRounding As DBStructure.frmRounding = Open(Of DBStructure.frmRounding)("mnurounding")
         Dim dtvRounding As DataView = Grid(frmRounding, "grdRounding")
         Assert.Contains("Please choose a rounding direction for every digit.", Click(frmRounding, "btnSave"))
@@ -338,7 +329,7 @@ Public Class PricingTests
     End Sub
 
     Private Shared Function YesNoID(ByVal eValue As YesNoType) As Long
-        Return CLng(Rows("SELECT [ID] FROM [Param] WHERE [Param] = 'YESNO' AND [NumField1] = " & CInt(eValue))(0)(0))
+        Return CLng(Scalar("SELECT [ID] FROM [Param] WHERE [Param] = 'YESNO' AND [NumField1] = @Value", New Hashtable From {{"@Value", CInt(eValue)}}))
     End Function
 
     <Fact>

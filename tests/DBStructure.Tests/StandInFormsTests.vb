@@ -12,23 +12,10 @@ Imports LANTAVIA.Enums
 Public Class StandInFormsTests
 
     Public Sub New()
-        Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
-        For Each sFile As String In {".sqlite", ".sqlite-wal", ".sqlite-shm"}
-            File.Delete(Path.Combine(Environment.CurrentDirectory, "StandInFormsTest" & sFile))
-        Next
-        Dim typServerInfo As New IniFile.cls_ServerInfo
-        typServerInfo.Databases.Add(New IniFile.cls_Database With {.ClientIPAddress = "127.0.0.1", .DatabaseName = "StandInFormsTest"})
-        Assert.True(New IniFile.Processor(New CentralHandlerLibrary.Handler("Test", True, 0, False, "", "")).WriteIniFile(typServerInfo))
-        Assert.True(Mod_Start.Initialise())
-        gchlHandler.SuppressMessages = True
+        StartWithNewDatabase("StandInFormsTest")
         ' A new database, as a program started on it: no list rows kept from another.
         DBStructure.clsParamVar.Reset(gtypConnection)
     End Sub
-
-    Private Shared Function Insert(ByVal sSQL As String, ByVal htValues As Hashtable) As Long
-        Assert.True(gtypConnection.dbcConnector.ExecSQL(sSQL, htValues), "" & gtypConnection.dbcConnector.GetErrorException?.Message)
-        Return gtypConnection.dbcConnector.Identity
-    End Function
 
     <Fact>
     Public Sub ProductionLineDay_CountsTheDaysScheduleRows_OfItsLineOnly()
@@ -261,12 +248,11 @@ Public Class StandInFormsTests
         Insert("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [UserID]) VALUES (@Type, 9001, @Action, GETDATE(), @UserID)", htValues)
         DBStructure.clsServerQueue.ProcessQueue(gtypConnection, Nothing, True)
 
-        Dim fnRows As Func(Of String, String()) = Function(sSQL) gtypConnection.dbcConnector.GetDataSet(sSQL).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(o) If(TypeOf o Is String, o, CDec(o))))).ToArray
-        Assert.Equal(New String() {}, fnRows("SELECT [LastError] FROM [ServerQueue]"))
-        Assert.Equal({DBStructure.clsParamVar.GetID(gtypConnection, "STOCK_ORDER_STATUS", eStockOrderStatus.Transferred) & " Booked"}, fnRows("SELECT [StatusID], [Reference] FROM [StockOrder]"))
-        Assert.Equal({"10 10 0 0"}, fnRows("SELECT [QtyOrdered], [SOHQtyOrdered], [QtyReceived], [SOHQtyReceived] FROM [StockOrderLine]"))
-        Assert.Equal({"10 0 B1 " & lBinID}, fnRows("SELECT [QtyOrdered], [QtyReceived], [SerialBatch], [BinLocationID] FROM [StockOrderBatchDetail] WHERE [StockOrderLineID] = (SELECT [ID] FROM [StockOrderLine])"))
-        Assert.Equal({"10"}, fnRows("SELECT [OnOrderQty] FROM [WMS_ProdWH]"))
+        Assert.Equal(New String() {}, ReadLines("SELECT [LastError] FROM [ServerQueue]", " "))
+        Assert.Equal({DBStructure.clsParamVar.GetID(gtypConnection, "STOCK_ORDER_STATUS", eStockOrderStatus.Transferred) & " Booked"}, ReadLines("SELECT [StatusID], [Reference] FROM [StockOrder]", " "))
+        Assert.Equal({"10 10 0 0"}, ReadLines("SELECT [QtyOrdered], [SOHQtyOrdered], [QtyReceived], [SOHQtyReceived] FROM [StockOrderLine]", " "))
+        Assert.Equal({"10 0 B1 " & lBinID}, ReadLines("SELECT [QtyOrdered], [QtyReceived], [SerialBatch], [BinLocationID] FROM [StockOrderBatchDetail] WHERE [StockOrderLineID] = (SELECT [ID] FROM [StockOrderLine])", " "))
+        Assert.Equal({"10"}, ReadLines("SELECT [OnOrderQty] FROM [WMS_ProdWH]", " "))
     End Sub
 
     <Fact>
@@ -322,12 +308,11 @@ Public Class StandInFormsTests
         Insert("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [UserID]) VALUES (@Type, @SlipID, @Action, GETDATE(), @UserID)", htValues)
         DBStructure.clsServerQueue.ProcessQueue(gtypConnection, Nothing, True)
 
-        Dim fnRows As Func(Of String, String()) = Function(sSQL) gtypConnection.dbcConnector.GetDataSet(sSQL).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(o) If(TypeOf o Is String, o, CDec(o))))).ToArray
-        Assert.Equal(New String() {}, fnRows("SELECT [LastError] FROM [ServerQueue]"))
-        Assert.Equal({"3 3", "5 5"}, fnRows("SELECT [QtyOrdered], [QtyShipped] FROM [CustomerOrderLine] ORDER BY [ID]"))
-        Assert.Equal({lBins(0) & " 2 0", lBins(1) & " 8 8"}, fnRows("SELECT [BinLocationID], [SOHQty], [ReservedQty] FROM [WMS_ProdWHBatchBin] ORDER BY [BinLocationID]"))
-        Assert.Equal({"8"}, fnRows("SELECT [CommittedQty] FROM [WMS_ProdWHBatch]"))
-        Assert.Equal({DBStructure.clsParamVar.GetID(gtypConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.Picked) & " 1"}, fnRows("SELECT DISTINCT [OperationalStatusID], [WasPicked] FROM [CustomerOrder]"))
+        Assert.Equal(New String() {}, ReadLines("SELECT [LastError] FROM [ServerQueue]", " "))
+        Assert.Equal({"3 3", "5 5"}, ReadLines("SELECT [QtyOrdered], [QtyShipped] FROM [CustomerOrderLine] ORDER BY [ID]", " "))
+        Assert.Equal({lBins(0) & " 2 0", lBins(1) & " 8 8"}, ReadLines("SELECT [BinLocationID], [SOHQty], [ReservedQty] FROM [WMS_ProdWHBatchBin] ORDER BY [BinLocationID]", " "))
+        Assert.Equal({"8"}, ReadLines("SELECT [CommittedQty] FROM [WMS_ProdWHBatch]", " "))
+        Assert.Equal({DBStructure.clsParamVar.GetID(gtypConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.Picked) & " 1"}, ReadLines("SELECT DISTINCT [OperationalStatusID], [WasPicked] FROM [CustomerOrder]", " "))
     End Sub
 
     <Fact>
@@ -350,11 +335,10 @@ Public Class StandInFormsTests
         Insert("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [UserID]) VALUES (@Type, 7001, @Action, GETDATE(), @UserID)", htValues)
         DBStructure.clsServerQueue.ProcessQueue(gtypConnection, Nothing, True)
 
-        Dim fnRows As Func(Of String, String()) = Function(sSQL) gtypConnection.dbcConnector.GetDataSet(sSQL).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(o) If(TypeOf o Is String, o, CDec(o))))).ToArray
-        Assert.Equal(New String() {}, fnRows("SELECT [LastError] FROM [ServerQueue]"))
-        Assert.Equal({htValues("@Received") & " Came in DD7"}, fnRows("SELECT [StatusID], [Reference], [DeliveryDocketNo] FROM [PurchaseOrder]"))
-        Assert.Equal({"6 6"}, fnRows("SELECT [QtyOrdered], [QtyReceived] FROM [PurchaseOrderLine]"))
-        Assert.Equal({"6 L1 " & lBinID}, fnRows("SELECT [QtyReceived], [SerialBatch], [BinLocationID] FROM [PurchaseOrderBatchDetail]"))
+        Assert.Equal(New String() {}, ReadLines("SELECT [LastError] FROM [ServerQueue]", " "))
+        Assert.Equal({htValues("@Received") & " Came in DD7"}, ReadLines("SELECT [StatusID], [Reference], [DeliveryDocketNo] FROM [PurchaseOrder]", " "))
+        Assert.Equal({"6 6"}, ReadLines("SELECT [QtyOrdered], [QtyReceived] FROM [PurchaseOrderLine]", " "))
+        Assert.Equal({"6 L1 " & lBinID}, ReadLines("SELECT [QtyReceived], [SerialBatch], [BinLocationID] FROM [PurchaseOrderBatchDetail]", " "))
     End Sub
 
     <Fact>
@@ -394,8 +378,7 @@ Public Class StandInFormsTests
                    New Hashtable From {{"@OrderID", lOrderID}, {"@ProductID", lProductID}, {"@WarehouseID", lWarehouseID}, {"@Qty", dQty}})
             Assert.True(DBStructure.clsSalesOrderLine.ReApplyCommittments(lOrderID, lPickJob, gtypConnection))
         Next
-        Dim fnRows As Func(Of String, String()) = Function(sSQL) gtypConnection.dbcConnector.GetDataSet(sSQL).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(o) If(TypeOf o Is String, o, CDec(o))))).ToArray
-        Assert.Equal({"8"}, fnRows("SELECT [CommittedQty] FROM [WMS_ProdWH]"))
+        Assert.Equal({"8"}, ReadLines("SELECT [CommittedQty] FROM [WMS_ProdWH]", " "))
 
         ' The handheld picked all eight from A-01, and the server's queue applies the pick.
         Dim htValues As New Hashtable From {{"@SlipID", lSlipID}, {"@ProductID", lProductID}, {"@BinID", lBinID}, {"@UserID", gchlHandler.UserID},
@@ -406,12 +389,12 @@ Public Class StandInFormsTests
         Insert("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [UserID]) VALUES (@Type, @SlipID, @Action, GETDATE(), @UserID)", htValues)
         DBStructure.clsServerQueue.ProcessQueue(gtypConnection, Nothing, True)
 
-        Assert.Equal(New String() {}, fnRows("SELECT [LastError] FROM [ServerQueue]"))
-        Assert.Equal({"3 3", "5 5"}, fnRows("SELECT [QtyOrdered], [QtyShipped] FROM [SalesOrderLine] ORDER BY [ID]"))
-        Assert.Equal({"10 8"}, fnRows("SELECT [SOHQty], [ReservedQty] FROM [WMS_ProdWHBatchBin]"))
-        Assert.Equal({"0"}, fnRows("SELECT [CommittedQty] FROM [WMS_ProdWH]"))
+        Assert.Equal(New String() {}, ReadLines("SELECT [LastError] FROM [ServerQueue]", " "))
+        Assert.Equal({"3 3", "5 5"}, ReadLines("SELECT [QtyOrdered], [QtyShipped] FROM [SalesOrderLine] ORDER BY [ID]", " "))
+        Assert.Equal({"10 8"}, ReadLines("SELECT [SOHQty], [ReservedQty] FROM [WMS_ProdWHBatchBin]", " "))
+        Assert.Equal({"0"}, ReadLines("SELECT [CommittedQty] FROM [WMS_ProdWH]", " "))
         Dim lPicked As Long = DBStructure.clsParamVar.GetID(gtypConnection, "SALES_ORDER_PHYSICAL_STATUS", eSalesOrdPhysicalStatus.Picked)
-        Assert.Equal({CStr(lPicked)}, fnRows("SELECT [OperationalStatusID] FROM [SalesOrder] UNION SELECT [StatusID] FROM [SalesOrderBulkSlip]"))
+        Assert.Equal({CStr(lPicked)}, ReadLines("SELECT [OperationalStatusID] FROM [SalesOrder] UNION SELECT [StatusID] FROM [SalesOrderBulkSlip]", " "))
     End Sub
 
     <Fact>
@@ -492,12 +475,11 @@ Public Class StandInFormsTests
         Insert("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [UserID]) VALUES (@Type, @VerificationID, 0, GETDATE(), @UserID)", htValues)
         DBStructure.clsServerQueue.ProcessQueue(gtypConnection, Nothing, True)
 
-        Dim fnRows As Func(Of String, String()) = Function(sSQL) gtypConnection.dbcConnector.GetDataSet(sSQL).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(o) If(TypeOf o Is String, o, CDec(o))))).ToArray
-        Assert.Equal(New String() {}, fnRows("SELECT [LastError] FROM [ServerQueue]"))
-        Assert.Equal({"6"}, fnRows("SELECT [SOHQty] FROM [WMS_ProdWHBatchBin] UNION SELECT [SOHQty] FROM [WMS_ProdWHBatch] UNION SELECT [SOHQty] FROM [WMS_ProdWH]"))
-        Assert.Equal({"-4"}, fnRows("SELECT [Qty] FROM [WMS_StockTransaction] WHERE [TransactionType] = " & CInt(StockTransType.STOCKDESPATCH)))
+        Assert.Equal(New String() {}, ReadLines("SELECT [LastError] FROM [ServerQueue]", " "))
+        Assert.Equal({"6"}, ReadLines("SELECT [SOHQty] FROM [WMS_ProdWHBatchBin] UNION SELECT [SOHQty] FROM [WMS_ProdWHBatch] UNION SELECT [SOHQty] FROM [WMS_ProdWH]", " "))
+        Assert.Equal({"-4"}, ReadLines("SELECT [Qty] FROM [WMS_StockTransaction] WHERE [TransactionType] = @Type", " ", New Hashtable From {{"@Type", CInt(StockTransType.STOCKDESPATCH)}}))
         Assert.Equal({DBStructure.clsCustomerOrderPhysicalStatusVariables.GetStatusID(eCustOrdPhysicalStatus.Despatched, gtypConnection) & " 1"},
-                     fnRows("SELECT [CustomerOrder].[OperationalStatusID], [TMS_Manifest].[LabelsVerifiedFlag] FROM [CustomerOrder], [TMS_Manifest]"))
+                     ReadLines("SELECT [CustomerOrder].[OperationalStatusID], [TMS_Manifest].[LabelsVerifiedFlag] FROM [CustomerOrder], [TMS_Manifest]", " "))
     End Sub
 
     <Fact>

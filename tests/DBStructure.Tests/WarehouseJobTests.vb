@@ -16,17 +16,9 @@ Public Class WarehouseJobTests
     Private _lDebtorID, _lPrincipalID, _lWarehouseID, _lBinID, _lProductID As Long
 
     Public Sub New()
-        Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
         _iTest += 1
         Dim sDatabase As String = "WarehouseJobTest" & _iTest
-        For Each sFile As String In {".sqlite", ".sqlite-wal", ".sqlite-shm"}
-            File.Delete(Path.Combine(Environment.CurrentDirectory, sDatabase & sFile))
-        Next
-        Dim typServerInfo As New IniFile.cls_ServerInfo
-        typServerInfo.Databases.Add(New IniFile.cls_Database With {.ClientIPAddress = "127.0.0.1", .DatabaseName = sDatabase})
-        Assert.True(New IniFile.Processor(New CentralHandlerLibrary.Handler("Test", True, 0, False, "", "")).WriteIniFile(typServerInfo))
-        Assert.True(Mod_Start.Initialise())
-        gchlHandler.SuppressMessages = True
+        StartWithNewDatabase(sDatabase)
         Assert.True(gsecSecurity.Login("admin", "admin", False))
 
         ' What the customer, principal, warehouse, bin and product screens would have saved.
@@ -45,10 +37,6 @@ Public Class WarehouseJobTests
         Assert.True(DBStructure.clsProductWarehouse.InsertWMS_ProdWH(gtypConnection, New cls_WMS_ProdWH With {.ProductID = _lProductID, .WarehouseID = _lWarehouseID, .PrincipalID = _lPrincipalID, .Active = YesNoType.Yes}))
         gchlHandler.GetMessageHistory()
     End Sub
-
-    Private Shared Function Scalar(ByVal sSQL As String, Optional ByVal htParameters As Hashtable = Nothing) As Object
-        Return gtypConnection.dbcConnector.GetDataSet(sSQL, "Table", If(htParameters, New Hashtable)).Tables(0).Rows(0)(0)
-    End Function
 
     ''' <summary>The stock on hand of the product by bin, by batch and in its warehouse.</summary>
     Private Shared Function Stock() As Decimal()
@@ -324,7 +312,7 @@ Public Class WarehouseJobTests
         Dim lBin2 As Long = NewBin("A-02")
         Dim typPutAway As New cls_WMS_PutAway With {.PutAwayDate = Today, .WarehouseID = _lWarehouseID, .BinLocationID = _lBinID, .PrincipalID = _lPrincipalID, .SystemType = e_SystemType.WMS}
         Assert.True(DBStructure.clsPutAway.PopulateSuggestedBins(typPutAway, gtypConnection), Why())
-        Assert.Equal("BOLT:15", String.Join(";", typPutAway.Lines.Select(Function(typLine) CStr(Scalar("SELECT [Code] FROM [Product] WHERE [ID] = " & typLine.ProductID)) & ":" & typLine.StockQty)))
+        Assert.Equal("BOLT:15", String.Join(";", typPutAway.Lines.Select(Function(typLine) CStr(Scalar("SELECT [Code] FROM [Product] WHERE [ID] = @ID", New Hashtable From {{"@ID", typLine.ProductID}})) & ":" & typLine.StockQty)))
         ' All of it to the other bin, the only one it can go to.
         Assert.Equal(lBin2 & ":15", String.Join(";", typPutAway.BatchBins.Select(Function(typBin) typBin.BinLocationID & ":" & typBin.PickedQty)))
         Assert.Equal("", gchlHandler.GetMessageHistory())

@@ -1,0 +1,42 @@
+Imports Client
+
+''' <summary>
+''' What the test classes of this project share: the client's start on a new stand-in database of
+''' the test folder, and its rows written and read through the client's connection.
+''' </summary>
+Friend Module TestDatabase
+
+    ''' <summary>
+    ''' Starts the client as Mod_Start does on a new database sDatabaseName: its files deleted,
+    ''' Server.dat written for this machine, Initialise run and its messages suppressed.
+    ''' </summary>
+    Friend Sub StartWithNewDatabase(ByVal sDatabaseName As String)
+        Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
+        For Each sFile As String In {".sqlite", ".sqlite-wal", ".sqlite-shm"}
+            File.Delete(Path.Combine(Environment.CurrentDirectory, sDatabaseName & sFile))
+        Next
+        Dim typServerInfo As New IniFile.cls_ServerInfo
+        typServerInfo.Databases.Add(New IniFile.cls_Database With {.ClientIPAddress = "127.0.0.1", .DatabaseName = sDatabaseName})
+        Assert.True(New IniFile.Processor(New CentralHandlerLibrary.Handler("Test", True, 0, False, "", "")).WriteIniFile(typServerInfo))
+        Assert.True(Mod_Start.Initialise())
+        gchlHandler.SuppressMessages = True
+    End Sub
+
+    ''' <summary>Runs sSQL with its values; the ID it gave.</summary>
+    Friend Function Insert(ByVal sSQL As String, ByVal htValues As Hashtable) As Long
+        Assert.True(gtypConnection.dbcConnector.ExecSQL(sSQL, htValues), "" & gtypConnection.dbcConnector.GetErrorException?.Message)
+        Return gtypConnection.dbcConnector.Identity
+    End Function
+
+    ''' <summary>The first value of the first row of sSQL.</summary>
+    Friend Function Scalar(ByVal sSQL As String, Optional ByVal htParameters As Hashtable = Nothing) As Object
+        Return gtypConnection.dbcConnector.GetDataSet(sSQL, "Table", If(htParameters, New Hashtable)).Tables(0).Rows(0)(0)
+    End Function
+
+    ''' <summary>The rows of sSQL, each as its values (numbers as decimals) joined by sSeparator.</summary>
+    Friend Function ReadLines(ByVal sSQL As String, Optional ByVal sSeparator As String = "|", Optional ByVal htParameters As Hashtable = Nothing) As String()
+        Return gtypConnection.dbcConnector.GetDataSet(sSQL, "Table", If(htParameters, New Hashtable)).Tables(0).Rows.Cast(Of DataRow).
+            Select(Function(r) String.Join(sSeparator, r.ItemArray.Select(Function(o) If(TypeOf o Is String, o, CStr(CDec(o)))))).ToArray
+    End Function
+
+End Module
