@@ -2,8 +2,9 @@ Imports Client
 Imports LANTAVIA.Enums
 
 ''' <summary>
-''' The client's start as Mod_Start runs it (Server.dat, database, handler, security), the login,
-''' and the menu's application object. Each test starts on a new stand-in database, ClientTest.
+''' The client's start as Mod_Start runs it (Server.dat, database, handler, security, Log.dat), the
+''' login, and the menu with screens its lines open (the log viewer, a browse list, the text dialog).
+''' Each test starts on a new stand-in database, ClientTest.
 ''' </summary>
 Public Class ClientTests
 
@@ -62,9 +63,9 @@ Public Class ClientTests
             Dim lstShown = Function() lvwListing.Items.Cast(Of ListViewItem).SelectMany(Function(itm) itm.SubItems.Cast(Of ListViewItem.ListViewSubItem)).Select(Function(sub_) sub_.Text).ToList
             Assert.Contains("first entry", lstShown())
             Assert.Contains("second entry", lstShown())
-            ' The designer hides the date range; shown, it filters: from tomorrow on, today's entries are left out.
+            ' The viewer opens on today's range, shown; from tomorrow on, today's entries are left out.
             Dim dtpFrom As DateTimePicker = frmLog.Controls.Find("dtpFrom", True).Single
-            dtpFrom.Visible = True
+            Assert.True(dtpFrom.Visible)
             dtpFrom.Value = Today.AddDays(1)
             Assert.DoesNotContain("second entry", lstShown())
             frmLog.Close()
@@ -183,45 +184,6 @@ Public Class ClientTests
             frmMain.OpenScreen()
             Assert.True(frmPassword.IsDisposed)
         End Using
-    End Sub
-
-    <Fact>
-    Public Sub CustomerRatePrinting_AsksForTheCustomer_AndItsReportHoldsTheCustomersPrices()
-        ' A customer-and-product pricing header (its tables' type enums: debtor 1, product 11, each made when the seed lacks it) pricing both products for CUST02.
-        Dim sTable As String = "(SELECT MIN(T.[ID]) FROM [Param] AS T INNER JOIN [Param] AS E ON E.[ID] = T.[NumField1] WHERE T.[Param] = 'PRICING_TABLE' AND E.[NumField1] = {0})"
-        For Each sSQL As String In {"INSERT INTO [Debtor] ([DebtorNo], [DebtorName]) VALUES ('CUST01', 'Harbour Foods'), ('CUST02', 'Northside Traders')",
-                                    "INSERT INTO [Product] ([Code], [LongDescription]) VALUES ('PRD01', 'Olive oil 1L'), ('PRD02', 'Rice 5kg')",
-                                    "INSERT INTO [Param] ([Param], [Code], [NumField1]) SELECT 'PRICING_TABLE_TYPE_ENUM', '1', 1 WHERE NOT EXISTS (SELECT 1 FROM [Param] WHERE [Param] = 'PRICING_TABLE_TYPE_ENUM' AND [NumField1] = 1)",
-                                    "INSERT INTO [Param] ([Param], [Code], [NumField1]) SELECT 'PRICING_TABLE_TYPE_ENUM', '11', 11 WHERE NOT EXISTS (SELECT 1 FROM [Param] WHERE [Param] = 'PRICING_TABLE_TYPE_ENUM' AND [NumField1] = 11)",
-                                    "INSERT INTO [Param] ([Param], [Code], [NumField1]) SELECT 'PRICING_TABLE', E.[Code], E.[ID] FROM [Param] AS E WHERE E.[Param] = 'PRICING_TABLE_TYPE_ENUM' AND E.[NumField1] IN (1, 11) AND NOT EXISTS (SELECT 1 FROM [Param] AS T WHERE T.[Param] = 'PRICING_TABLE' AND T.[NumField1] = E.[ID])",
-                                    "INSERT INTO [PricingHeader] ([PricingTableTypeID_1], [PricingTableID_1], [PricingTableTypeID_2], [PricingTableID_2]) SELECT " & String.Format(sTable, 1) & ", 2, " & String.Format(sTable, 11) & ", [ID] FROM [Product]",
-                                    "INSERT INTO [PricingEffectiveDate] ([PricingHeaderID], [EffectiveDate], [FixedValue]) SELECT [ID], '20260101', 10 + [ID] FROM [PricingHeader]"}
-            Assert.True(gtypConnection.dbcConnector.ExecSQL(sSQL), sSQL)
-        Next
-        Assert.True(gsecSecurity.Login("admin", "admin", False))
-        Using frmMain As New frmMenu
-            gchlHandler.ApplicationObject = frmMain
-            frmMain.Show()
-            Dim lstScreens As ListBox = frmMain.Controls.OfType(Of ListBox).Single
-            Dim sAsked As String = Nothing
-            WhenShown(Of DBStructure.frmCustomerPriceListPrinting)(Sub(frmShown)
-                                                                      sAsked = frmShown.Text
-                                                                      CType(frmShown.Controls.Find("btnExit", True).Single, Button).PerformClick()
-                                                                  End Sub)
-            lstScreens.SelectedIndex = lstScreens.Items.Cast(Of Object).Select(Function(oItem) lstScreens.GetItemText(oItem)).ToList.IndexOf("Customer Rate Printing")
-            frmMain.OpenScreen()
-            Assert.Equal("Customer Price List", sAsked)
-        End Using
-        ' The report CustomerPricingPrinting.PrintPriceList prints for CUST02, with its conditions.
-        Dim dtsReport As DataSet = Nothing
-        Dim sReportXML As String = ""
-        Assert.True(DBStructure.clsPrinting.GetPrintingData("PRICING_CUSTOMER_RATES", dtsReport, sReportXML, New Hashtable, gtypConnection,
-                                                            New Hashtable From {{"%customerid%", 2}, {"%date_effective%", gtypConnection.dbcConnector.Date2SQL(Today)},
-                                                                                {"%datefrom_fordisplay%", gtypConnection.dbcConnector.Date2SQL(Today)}, {"%dateto_fordisplay%", gtypConnection.dbcConnector.Date2SQL(Today)},
-                                                                                {"%pricing_condition%", ""}}))
-        Assert.Contains("%PRODUCT_CODE%", sReportXML)
-        Assert.Equal({"PRD01 11", "PRD02 12"}, dtsReport.Tables(0).Rows.Cast(Of DataRow).Select(Function(drw) drw("PRODUCT_CODE").ToString & " " & Val(drw("PRICE").ToString)))
-        Assert.Equal("Northside Traders", dtsReport.Tables(0).Rows(0)("CUSTOMER_NAME"))
     End Sub
 
     <Fact>

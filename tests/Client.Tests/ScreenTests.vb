@@ -160,24 +160,19 @@ Public Class ScreenTests
         Assert.Equal("Clerks", Ctl(Of Control)(frmGroup, "txtDescription").Text)
     End Sub
 
-    <Fact>
-    Public Sub UserGroup_ReopenedShowsItsName()
-        Dim frmEntry As Form = Open(Of BrataTec.frmUserGroup)("mnuusergroup_entry")
-        Ctl(Of Control)(frmEntry, "txtGroupName").Text = "CLERKS"
-        Ctl(Of Control)(frmEntry, "txtDescription").Text = "Clerks"
-        Ctl(Of Button)(frmEntry, "btnSave").PerformClick()
-        Dim lGroupID As Long = CLng(gtypConnection.dbcConnector.GetDataSet("SELECT [ID] FROM [UserGroup]").Tables(0).Rows(0)(0))
-        Dim frmGroup As Form = Open(Of BrataTec.frmUserGroup)("mnuusergroup_edit", Sub(frm) frm.UserGroup = New LANTAVIA.Entities.TB_UserGroup With {.ID = lGroupID})
-        Assert.Equal("CLERKS", Ctl(Of Control)(frmGroup, "txtGroupName").Text)
-    End Sub
-
-    <Fact>
-    Public Sub Pricing_QuantityBreaksKeepTheOrderTheyAreTypedIn()
+    ''' <summary>A pricing code CUSTRATE keyed by a customer table, as a set-up puts them in; the IDs of the table and the code.</summary>
+    Private Shared Function AddCustomerRateCode() As (TableID As Long, CodeID As Long)
         Dim lEnumID As Long = Exec("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', @Enum, 'Customer', @Enum, 'Customer')",
                                    New Hashtable From {{"@Enum", CInt(enumPricingTableType.Debtor)}})
         Dim lTableID As Long = Exec("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PRICING_TABLE', 'DEBTOR', 'Customer', @Enum)", New Hashtable From {{"@Enum", lEnumID}})
         Dim lCodeID As Long = Exec("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [FlagField1], [TextField3]) VALUES ('PRICING_CODE', 'CUSTRATE', 'Customer rate', @Table, 1, @Type)",
                                    New Hashtable From {{"@Table", lTableID}, {"@Type", CInt(enumPricingType.TMS_Pricing)}})
+        Return (lTableID, lCodeID)
+    End Function
+
+    <Fact>
+    Public Sub Pricing_QuantityBreaksKeepTheOrderTheyAreTypedIn()
+        Dim lCodeID As Long = AddCustomerRateCode().CodeID
         Dim frmPricing As DBStructure.frmPricing = Open(Of DBStructure.frmPricing)("mnupricing_entry")
         Ctl(Of LANTAVIA_DX_Controls.LANTAVIA_DX_Textbox_Advanced)(frmPricing, "txtPricingCode").PopulateDetails(lCodeID)
         Type(frmPricing, "grdQtyBreak", 0, "QtyFrom", "1")
@@ -187,11 +182,8 @@ Public Class ScreenTests
 
     <Fact>
     Public Sub PricingListing_ShowsItsAmountsInTheLanguagesFormat()
-        Dim lEnumID As Long = Exec("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', @Enum, 'Customer', @Enum, 'Customer')",
-                                   New Hashtable From {{"@Enum", CInt(enumPricingTableType.Debtor)}})
-        Dim lTableID As Long = Exec("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PRICING_TABLE', 'DEBTOR', 'Customer', @Enum)", New Hashtable From {{"@Enum", lEnumID}})
-        Dim lCodeID As Long = Exec("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [FlagField1], [TextField3]) VALUES ('PRICING_CODE', 'CUSTRATE', 'Customer rate', @Table, 1, @Type)",
-                                   New Hashtable From {{"@Table", lTableID}, {"@Type", CInt(enumPricingType.TMS_Pricing)}})
+        Dim typCode = AddCustomerRateCode()
+        Dim lTableID As Long = typCode.TableID, lCodeID As Long = typCode.CodeID
         Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [Debtor] ([DebtorNo], [DebtorName]) VALUES ('CUST1', 'First customer')"))
         Dim htbKeys As New Hashtable From {{"@Code", lCodeID}, {"@Table", lTableID}, {"@Type", CInt(enumPricingType.TMS_Pricing)}, {"@Date", Today.AddDays(-1)}}
         Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [PricingHeader] ([PricingCodeID], [PricingTableTypeID_1], [PricingTableID_1], [PricingTypeID]) SELECT @Code, @Table, [ID], @Type FROM [Debtor]", htbKeys))

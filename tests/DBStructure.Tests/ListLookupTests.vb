@@ -48,14 +48,8 @@ Public Class ListLookupTests
         StartWithNewDatabase("ListLookupCancelTest")
         ' Ten in a bin; an order of four entered on it, its batch line committed and reserved there.
         Dim lDebtorID As Long = Insert("INSERT INTO [Debtor] ([DebtorNo], [DebtorName]) VALUES ('CUST1', 'Customer One')", Nothing)
-        Dim lPrincipalID As Long = Insert("INSERT INTO [WMS_Principal] ([CustomerID]) VALUES (@DebtorID)", New Hashtable From {{"@DebtorID", lDebtorID}})
-        Dim lWarehouseID As Long = Insert("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES ('WH1', 'WH1')", Nothing)
-        Dim lBinID As Long = Insert("INSERT INTO [WMS_BinLocation] ([Code], [Description], [WarehouseID]) VALUES ('A-01', 'A-01', @WarehouseID)", New Hashtable From {{"@WarehouseID", lWarehouseID}})
-        Dim lProductID As Long = Insert("INSERT INTO [Product] ([Code], [ShortDescription], [LongDescription]) VALUES ('BOLT', 'BOLT', 'BOLT')", Nothing)
-        Assert.True(clsProductWarehouse.InsertWMS_ProdWH(gtypConnection, New cls_WMS_ProdWH With {.ProductID = lProductID, .WarehouseID = lWarehouseID, .PrincipalID = lPrincipalID, .Active = YesNoType.Yes}))
-        Assert.True(clsStockAdjustment.SaveStockAdjustment({New cls_WMS_StockTransaction With {
-            .PrincipalID = lPrincipalID, .WarehouseID = lWarehouseID, .ProductID = lProductID, .BinLocationID = lBinID, .Qty = 10, .TransactionQty = 10,
-            .TransactionType = StockTransType.STOCKADJUST, .TransactionDate = Now, .DocumentDate = Today, .UserID = gchlHandler.UserID, .Reference = "Count"}}, gtypConnection))
+        Dim typStock = AddStockedProduct(lDebtorID, "BOLT", 10, "A-01")
+        Dim lPrincipalID As Long = typStock.PrincipalID, lWarehouseID As Long = typStock.WarehouseID, lBinID As Long = typStock.BinIDs(0), lProductID As Long = typStock.ProductID
         Dim typOrder As New cls_CustomerOrder With {.OrderNo = "CO1", .CustomerID = lDebtorID, .PrincipalID = lPrincipalID, .WarehouseID = lWarehouseID, .OrderDate = Today, .DeliveryDate = Today,
             .DateEntered = Now, .LastUpdated = Now, .DeliveryRequired = YesNoType.No, .ReleaseForPicking = YesNoType.No,
             .OperationalStatusID = clsParamVar.GetID(gtypConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.OpenOriginal),

@@ -80,24 +80,31 @@ Public Class MessagingJobTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' The set-up screens' rows an event notification needs: events and notifications switched on,
+    ''' the consignment-created event type with its data query sEventSQL, and the delivery and data
+    ''' types it is sent by (their codes and enum values). The IDs of the event, delivery and data types.
+    ''' </summary>
+    Private Shared Function AddConsignmentEventTypes(ByVal sEventSQL As String, ByVal sDeliveryCode As String, ByVal eDelivery As eNotificationDeliveryType,
+                                                     ByVal sDataCode As String, ByVal eData As eNotificationDataType) As Long()
+        For Each sPreference As String In {"ENABLE_EVENTS", "CREATE_NOTIFICATIONS", "PROCESS_NOTIFICATIONS"}
+            Insert("INSERT INTO [ClientPreferences] ([FieldName], [DefaultID]) VALUES (@Name, @Yes)", New Hashtable From {{"@Name", sPreference}, {"@Yes", CLng(Scalar("SELECT [ID] FROM [Param] WHERE [Param] = 'YESNO' AND [Code] = 'Yes'"))}})
+        Next
+        Dim sParam As String = "INSERT INTO [Param] ([Param], [Code], [NumField1], [NumField3], [TextField1]) VALUES (@Param, @Code, @NumField1, 0, @TextField1)"
+        Dim lIDs As Long() = {Insert(sParam, New Hashtable From {{"@Param", "EVENTTYPE"}, {"@Code", "CONSIGNMENT_CREATED"}, {"@NumField1", CInt(eEventType.ConsignmentCreated)}, {"@TextField1", "EVENT_CONSIGNMENT"}}),
+                              Insert(sParam, New Hashtable From {{"@Param", "NOTIFICATION_DELIVERYTYPE"}, {"@Code", sDeliveryCode}, {"@NumField1", CInt(eDelivery)}, {"@TextField1", ""}}),
+                              Insert(sParam, New Hashtable From {{"@Param", "NOTIFICATION_DATATYPE"}, {"@Code", sDataCode}, {"@NumField1", CInt(eData)}, {"@TextField1", ""}})}
+        Insert("INSERT INTO [SQL_Statements] ([Name], [SQL_Statement]) VALUES ('EVENT_CONSIGNMENT', @SQL)", New Hashtable From {{"@SQL", sEventSQL}})
+        Return lIDs
+    End Function
+
     <Fact>
     Public Sub ConsignmentEvent_BecomesOneEmailNotificationForTheDebtorsSetUp()
         With gtypConnection.dbcConnector
             ' The set-up screens' rows: events and notifications switched on, the event type naming its
             ' data query, the e-mail delivery and the debtor's event set-up with its e-mail template.
-            Dim lYesID As Long = CLng(Scalar("SELECT [ID] FROM [Param] WHERE [Param] = 'YESNO' AND [Code] = 'Yes'"))
-            For Each sPreference As String In {"ENABLE_EVENTS", "CREATE_NOTIFICATIONS", "PROCESS_NOTIFICATIONS"}
-                Assert.True(.ExecSQL("INSERT INTO [ClientPreferences] ([FieldName], [DefaultID]) VALUES (@Name, @Yes)", New Hashtable From {{"@Name", sPreference}, {"@Yes", lYesID}}))
-            Next
-            Dim sParam As String = "INSERT INTO [Param] ([Param], [Code], [NumField1], [NumField3], [TextField1]) VALUES (@Param, @Code, @NumField1, 0, @TextField1)"
-            Assert.True(.ExecSQL(sParam, New Hashtable From {{"@Param", "EVENTTYPE"}, {"@Code", "CONSIGNMENT_CREATED"}, {"@NumField1", CInt(eEventType.ConsignmentCreated)}, {"@TextField1", "EVENT_CONSIGNMENT"}}))
-            Dim lEventTypeID As Long = .Identity
-            Assert.True(.ExecSQL(sParam, New Hashtable From {{"@Param", "NOTIFICATION_DELIVERYTYPE"}, {"@Code", "EMAIL"}, {"@NumField1", CInt(eNotificationDeliveryType.Email)}, {"@TextField1", ""}}))
-            Dim lDeliveryTypeID As Long = .Identity
-            Assert.True(.ExecSQL(sParam, New Hashtable From {{"@Param", "NOTIFICATION_DATATYPE"}, {"@Code", "PDF"}, {"@NumField1", CInt(eNotificationDataType.PDF)}, {"@TextField1", ""}}))
-            Dim lDataTypeID As Long = .Identity
-            Assert.True(.ExecSQL("INSERT INTO [SQL_Statements] ([Name], [SQL_Statement]) VALUES ('EVENT_CONSIGNMENT', @SQL)",
-                                 New Hashtable From {{"@SQL", "SELECT [ID] AS [DebtorID], %ConsignmentID% AS [ConsignmentID] FROM [Debtor] WHERE [DebtorNo] = 'D100'"}}))
+            Dim lTypeIDs As Long() = AddConsignmentEventTypes("SELECT [ID] AS [DebtorID], %ConsignmentID% AS [ConsignmentID] FROM [Debtor] WHERE [DebtorNo] = 'D100'", "EMAIL", eNotificationDeliveryType.Email, "PDF", eNotificationDataType.PDF)
+            Dim lEventTypeID As Long = lTypeIDs(0), lDeliveryTypeID As Long = lTypeIDs(1), lDataTypeID As Long = lTypeIDs(2)
             ' The template's receiver type is one the debtor has no address of: its default address is taken.
             Assert.True(.ExecSQL("INSERT INTO [EmailDocumentTemplate] ([TemplateName], [Subject], [Active], [ReceiverEmailTypeID]) VALUES ('Consignment created', 'Your consignment', 1, 7)"))
             Dim lEmailTemplateID As Long = .Identity
@@ -227,19 +234,8 @@ Public Class MessagingJobTests
                 ' The set-up screens' rows: events on, the event type and its data
                 ' query, delivery by FTP as a flat file, and the debtor's event set-up naming the SFTP
                 ' server, its key and the file, which holds the consignment and the debtor.
-                Dim lYesID As Long = CLng(Scalar("SELECT [ID] FROM [Param] WHERE [Param] = 'YESNO' AND [Code] = 'Yes'"))
-                For Each sPreference As String In {"ENABLE_EVENTS", "CREATE_NOTIFICATIONS", "PROCESS_NOTIFICATIONS"}
-                    Assert.True(.ExecSQL("INSERT INTO [ClientPreferences] ([FieldName], [DefaultID]) VALUES (@Name, @Yes)", New Hashtable From {{"@Name", sPreference}, {"@Yes", lYesID}}))
-                Next
-                Dim sParam As String = "INSERT INTO [Param] ([Param], [Code], [NumField1], [NumField3], [TextField1]) VALUES (@Param, @Code, @NumField1, 0, @TextField1)"
-                Assert.True(.ExecSQL(sParam, New Hashtable From {{"@Param", "EVENTTYPE"}, {"@Code", "CONSIGNMENT_CREATED"}, {"@NumField1", CInt(eEventType.ConsignmentCreated)}, {"@TextField1", "EVENT_CONSIGNMENT"}}))
-                Dim lEventTypeID As Long = .Identity
-                Assert.True(.ExecSQL(sParam, New Hashtable From {{"@Param", "NOTIFICATION_DELIVERYTYPE"}, {"@Code", "FTP"}, {"@NumField1", CInt(eNotificationDeliveryType.FTP)}, {"@TextField1", ""}}))
-                Dim lDeliveryTypeID As Long = .Identity
-                Assert.True(.ExecSQL(sParam, New Hashtable From {{"@Param", "NOTIFICATION_DATATYPE"}, {"@Code", "FLATFILE"}, {"@NumField1", CInt(eNotificationDataType.FlatFile)}, {"@TextField1", ""}}))
-                Dim lDataTypeID As Long = .Identity
-                Assert.True(.ExecSQL("INSERT INTO [SQL_Statements] ([Name], [SQL_Statement]) VALUES ('EVENT_CONSIGNMENT', @SQL)",
-                                     New Hashtable From {{"@SQL", "SELECT [ID] AS [DebtorID], [DebtorNo], %ConsignmentID% AS [ConsignmentID] FROM [Debtor] WHERE [DebtorNo] = 'D100'"}}))
+                Dim lTypeIDs As Long() = AddConsignmentEventTypes("SELECT [ID] AS [DebtorID], [DebtorNo], %ConsignmentID% AS [ConsignmentID] FROM [Debtor] WHERE [DebtorNo] = 'D100'", "FTP", eNotificationDeliveryType.FTP, "FLATFILE", eNotificationDataType.FlatFile)
+                Dim lEventTypeID As Long = lTypeIDs(0), lDeliveryTypeID As Long = lTypeIDs(1), lDataTypeID As Long = lTypeIDs(2)
                 Dim sKey As String = File.ReadAllText(Path.Combine(sServer, "client_key"))
                 DBStructure.gEncryption.Encrypt(sKey)
                 DBStructure.gEncryption.Encrypt(sFingerprint)

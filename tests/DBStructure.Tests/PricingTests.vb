@@ -333,20 +333,6 @@ Public Class PricingTests
     End Function
 
     <Fact>
-    Public Sub LogViewer_OpensOnTodaysEntries_AndFiltersByTheDatesChosen()
-        Dim prcLog As New LogSystem.Processor
-        prcLog.WriteSystemLog(LogSystem.eLogType.WarningLog, "PricingTests", "today's entry")
-        Dim frmLog As Form = Open(Of Form)("mnulogviewer")
-        Dim lvwListing As ListView = Ctl(Of ListView)(frmLog, "lvwListing")
-        Dim fnShown = Function() lvwListing.Items.Cast(Of ListViewItem).SelectMany(Function(itm) itm.SubItems.Cast(Of ListViewItem.ListViewSubItem)).Select(Function(sub_) sub_.Text).ToList
-        Assert.Contains("today's entry", fnShown())
-        Dim dtpFrom As DateTimePicker = Ctl(Of DateTimePicker)(frmLog, "dtpFrom")
-        Assert.True(dtpFrom.Visible)
-        dtpFrom.Value = Today.AddDays(1)
-        Assert.DoesNotContain("today's entry", fnShown())
-    End Sub
-
-    <Fact>
     Public Sub SmallDialogs_RefuseBadInput_AndHandBackWhatWasEntered()
         Dim frmValue As DBStructure.frmGetValue = Open(Of DBStructure.frmGetValue)("mnugetvalue", Sub(frm)
                                                                                                       frm.StandardLabel = "Quantity"
@@ -366,12 +352,6 @@ Public Class PricingTests
         Click(frmNumber, "btnSave")
         Assert.True(frmNumber.Successful)
         Assert.Equal(4, frmNumber.EnteredNumber)
-
-        Dim frmText As DBStructure.frmTextSelection = Open(Of DBStructure.frmTextSelection)("mnutextselection", Sub(frm) frm.SelectionText = "Reference")
-        Ctl(Of Control)(frmText, "txtText").Text = "REF-1"
-        Click(frmText, "btnSave")
-        Assert.True(frmText.Successful)
-        Assert.Equal("REF-1", frmText.EnteredText)
 
         Dim frmQuestion As DBStructure.frmQuestionBox = Open(Of DBStructure.frmQuestionBox)("mnuquestionbox", Sub(frm)
                                                                                                              frm.LoadMessage("Which one?")

@@ -4,10 +4,12 @@ Imports LANTAVIA.Enums
 
 ''' <summary>
 ''' The SQL forms 004's business classes send that SQL Server accepts, and the database's own
-''' procedures and functions, run on the stand-in through the client's connection: a number
-''' written before a keyword, an UPDATE of a joined alias (in a batch with a table variable and a
-''' cursor), table functions in FROM and CROSS APPLY, procedures on EXEC, and a second connection
-''' while a transaction is open.
+''' procedures and functions, run on the stand-in through the client's connection, each sent by
+''' the business class or server queue whose job needs it: a number written before a keyword, an
+''' UPDATE of a joined alias (in a batch with a table variable and a cursor), table functions in
+''' FROM and CROSS APPLY, procedures on EXEC (the handheld queues' among them), an INSERT without a
+''' column list, a variable set row by row in an UPDATE, the catalog, the data wizard's views and
+''' schedules, dates kept in UTC, and a second connection while a transaction is open.
 ''' </summary>
 Public Class StandInFormsTests
 
@@ -138,15 +140,8 @@ Public Class StandInFormsTests
         Assert.True(gsecSecurity.Login("admin", "admin", False))
         ' Ten in bin A-01 by a stock adjustment; the handheld picks four of them in bin B-01 for dispatch bin DSP.
         Dim lDebtorID As Long = Insert("INSERT INTO [Debtor] ([DebtorNo], [DebtorName]) VALUES ('CUST1', 'Customer One')", Nothing)
-        Dim lPrincipalID As Long = Insert("INSERT INTO [WMS_Principal] ([CustomerID]) VALUES (@DebtorID)", New Hashtable From {{"@DebtorID", lDebtorID}})
-        Dim lWarehouseID As Long = Insert("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES ('WH1', 'WH1')", Nothing)
-        Dim lBins As Long() = {"A-01", "B-01", "DSP"}.Select(Function(sBin) Insert("INSERT INTO [WMS_BinLocation] ([Code], [Description], [WarehouseID]) VALUES (@Code, @Code, @WarehouseID)",
-                                                                                      New Hashtable From {{"@Code", sBin}, {"@WarehouseID", lWarehouseID}})).ToArray
-        Dim lProductID As Long = Insert("INSERT INTO [Product] ([Code], [ShortDescription], [LongDescription]) VALUES ('BOLT', 'BOLT', 'BOLT')", Nothing)
-        Assert.True(DBStructure.clsProductWarehouse.InsertWMS_ProdWH(gtypConnection, New cls_WMS_ProdWH With {.ProductID = lProductID, .WarehouseID = lWarehouseID, .PrincipalID = lPrincipalID, .Active = YesNoType.Yes}))
-        Assert.True(DBStructure.clsStockAdjustment.SaveStockAdjustment({New cls_WMS_StockTransaction With {
-            .PrincipalID = lPrincipalID, .WarehouseID = lWarehouseID, .ProductID = lProductID, .BinLocationID = lBins(0), .Qty = 10, .TransactionQty = 10,
-            .TransactionType = StockTransType.STOCKADJUST, .TransactionDate = Now, .DocumentDate = Today, .UserID = gchlHandler.UserID, .Reference = "Count"}}, gtypConnection))
+        Dim typStock = AddStockedProduct(lDebtorID, "BOLT", 10, "A-01", "B-01", "DSP")
+        Dim lPrincipalID As Long = typStock.PrincipalID, lWarehouseID As Long = typStock.WarehouseID, lBins As Long() = typStock.BinIDs, lProductID As Long = typStock.ProductID
 
         Dim typOrder As New cls_CustomerOrder With {.OrderNo = "CO1", .CustomerID = lDebtorID, .PrincipalID = lPrincipalID, .WarehouseID = lWarehouseID, .OrderDate = Today, .DeliveryDate = Today,
             .DateEntered = Now, .LastUpdated = Now, .DeliveryRequired = YesNoType.No, .OperationalStatusID = DBStructure.clsCustomerOrderPhysicalStatusVariables.GetStatusID(eCustOrdPhysicalStatus.Unpicked, gtypConnection)}
@@ -232,11 +227,8 @@ Public Class StandInFormsTests
     <Fact>
     Public Sub StockOrderBookedOnAHandheld_IsMadeWithItsLine_AndItsStockPutOnOrder()
         Assert.True(gsecSecurity.Login("admin", "admin", False))
-        Dim lPrincipalID As Long = Insert("INSERT INTO [WMS_Principal] ([CustomerID]) VALUES (0)", Nothing)
-        Dim lWarehouseID As Long = Insert("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES ('WH1', 'WH1')", Nothing)
-        Dim lBinID As Long = Insert("INSERT INTO [WMS_BinLocation] ([Code], [Description], [WarehouseID]) VALUES ('R-01', 'R-01', @WarehouseID)", New Hashtable From {{"@WarehouseID", lWarehouseID}})
-        Dim lProductID As Long = Insert("INSERT INTO [Product] ([Code], [ShortDescription], [LongDescription]) VALUES ('NUT', 'NUT', 'NUT')", Nothing)
-        Assert.True(DBStructure.clsProductWarehouse.InsertWMS_ProdWH(gtypConnection, New cls_WMS_ProdWH With {.ProductID = lProductID, .WarehouseID = lWarehouseID, .PrincipalID = lPrincipalID, .Active = YesNoType.Yes}))
+        Dim typStock = AddStockedProduct(0, "NUT", 0, "R-01")
+        Dim lPrincipalID As Long = typStock.PrincipalID, lWarehouseID As Long = typStock.WarehouseID, lBinID As Long = typStock.BinIDs(0), lProductID As Long = typStock.ProductID
 
         ' A new order booked on a handheld (its own number 9001): ten of a batch expected in the receipt bin, none received yet.
         Dim htValues As New Hashtable From {{"@PrincipalID", lPrincipalID}, {"@WarehouseID", lWarehouseID}, {"@ProductID", lProductID}, {"@BinID", lBinID},
@@ -273,15 +265,8 @@ Public Class StandInFormsTests
     Public Sub BulkPickSlip_PickedOnAHandheld_ShipsEachOrderItsShare_FromTheBinTheStockWasMovedTo()
         Assert.True(gsecSecurity.Login("admin", "admin", False))
         ' Ten in bin A-01; two orders of the same product, three and five, on one slip being picked.
-        Dim lPrincipalID As Long = Insert("INSERT INTO [WMS_Principal] ([CustomerID]) VALUES (0)", Nothing)
-        Dim lWarehouseID As Long = Insert("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES ('WH1', 'WH1')", Nothing)
-        Dim lBins As Long() = {"A-01", "B-01"}.Select(Function(sBin) Insert("INSERT INTO [WMS_BinLocation] ([Code], [Description], [WarehouseID]) VALUES (@Code, @Code, @WarehouseID)",
-                                                                              New Hashtable From {{"@Code", sBin}, {"@WarehouseID", lWarehouseID}})).ToArray
-        Dim lProductID As Long = Insert("INSERT INTO [Product] ([Code], [ShortDescription], [LongDescription]) VALUES ('BOLT', 'BOLT', 'BOLT')", Nothing)
-        Assert.True(DBStructure.clsProductWarehouse.InsertWMS_ProdWH(gtypConnection, New cls_WMS_ProdWH With {.ProductID = lProductID, .WarehouseID = lWarehouseID, .PrincipalID = lPrincipalID, .Active = YesNoType.Yes}))
-        Assert.True(DBStructure.clsStockAdjustment.SaveStockAdjustment({New cls_WMS_StockTransaction With {
-            .PrincipalID = lPrincipalID, .WarehouseID = lWarehouseID, .ProductID = lProductID, .BinLocationID = lBins(0), .Qty = 10, .TransactionQty = 10,
-            .TransactionType = StockTransType.STOCKADJUST, .TransactionDate = Now, .DocumentDate = Today, .UserID = gchlHandler.UserID, .Reference = "Count"}}, gtypConnection))
+        Dim typStock = AddStockedProduct(0, "BOLT", 10, "A-01", "B-01")
+        Dim lPrincipalID As Long = typStock.PrincipalID, lWarehouseID As Long = typStock.WarehouseID, lBins As Long() = typStock.BinIDs, lProductID As Long = typStock.ProductID
         Dim lPicking As Long = DBStructure.clsParamVar.GetID(gtypConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.Picking)
         Dim lSlipID As Long = Insert("INSERT INTO [CustomerOrderBulkSlip] ([SlipNumber], [StatusID], [AssignedToID], [PrincipalID], [WarehouseID]) VALUES ('S1', @Status, @UserID, @PrincipalID, @WarehouseID)",
                                      New Hashtable From {{"@Status", lPicking}, {"@UserID", gchlHandler.UserID}, {"@PrincipalID", lPrincipalID}, {"@WarehouseID", lWarehouseID}})
@@ -318,11 +303,8 @@ Public Class StandInFormsTests
     <Fact>
     Public Sub PurchaseOrderReceivedOnAHandheld_IsMadeWithItsReceivedLine()
         Assert.True(gsecSecurity.Login("admin", "admin", False))
-        Dim lPrincipalID As Long = Insert("INSERT INTO [WMS_Principal] ([CustomerID]) VALUES (0)", Nothing)
-        Dim lWarehouseID As Long = Insert("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES ('WH1', 'WH1')", Nothing)
-        Dim lBinID As Long = Insert("INSERT INTO [WMS_BinLocation] ([Code], [Description], [WarehouseID]) VALUES ('R-01', 'R-01', @WarehouseID)", New Hashtable From {{"@WarehouseID", lWarehouseID}})
-        Dim lProductID As Long = Insert("INSERT INTO [Product] ([Code], [ShortDescription], [LongDescription]) VALUES ('NUT', 'NUT', 'NUT')", Nothing)
-        Assert.True(DBStructure.clsProductWarehouse.InsertWMS_ProdWH(gtypConnection, New cls_WMS_ProdWH With {.ProductID = lProductID, .WarehouseID = lWarehouseID, .PrincipalID = lPrincipalID, .Active = YesNoType.Yes}))
+        Dim typStock = AddStockedProduct(0, "NUT", 0, "R-01")
+        Dim lPrincipalID As Long = typStock.PrincipalID, lWarehouseID As Long = typStock.WarehouseID, lBinID As Long = typStock.BinIDs(0), lProductID As Long = typStock.ProductID
 
         ' Six of a batch received on a handheld into bin R-01, with no order before it (its own number 7001).
         Dim htValues As New Hashtable From {{"@PrincipalID", lPrincipalID}, {"@WarehouseID", lWarehouseID}, {"@ProductID", lProductID}, {"@BinID", lBinID}, {"@UserID", gchlHandler.UserID},
@@ -361,14 +343,8 @@ Public Class StandInFormsTests
     Public Sub SalesOrderBulkPickSlip_PickedOnAHandheld_ShipsEachOrderItsShare_AndReservesInsteadOfCommitting()
         Assert.True(gsecSecurity.Login("admin", "admin", False))
         ' Ten in bin A-01; two sales orders of the same product, three and five, committed, on one slip whose pick job is out.
-        Dim lPrincipalID As Long = Insert("INSERT INTO [WMS_Principal] ([CustomerID]) VALUES (0)", Nothing)
-        Dim lWarehouseID As Long = Insert("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES ('WH1', 'WH1')", Nothing)
-        Dim lBinID As Long = Insert("INSERT INTO [WMS_BinLocation] ([Code], [Description], [WarehouseID]) VALUES ('A-01', 'A-01', @WarehouseID)", New Hashtable From {{"@WarehouseID", lWarehouseID}})
-        Dim lProductID As Long = Insert("INSERT INTO [Product] ([Code], [ShortDescription], [LongDescription]) VALUES ('BOLT', 'BOLT', 'BOLT')", Nothing)
-        Assert.True(DBStructure.clsProductWarehouse.InsertWMS_ProdWH(gtypConnection, New cls_WMS_ProdWH With {.ProductID = lProductID, .WarehouseID = lWarehouseID, .PrincipalID = lPrincipalID, .Active = YesNoType.Yes}))
-        Assert.True(DBStructure.clsStockAdjustment.SaveStockAdjustment({New cls_WMS_StockTransaction With {
-            .PrincipalID = lPrincipalID, .WarehouseID = lWarehouseID, .ProductID = lProductID, .BinLocationID = lBinID, .Qty = 10, .TransactionQty = 10,
-            .TransactionType = StockTransType.STOCKADJUST, .TransactionDate = Now, .DocumentDate = Today, .UserID = gchlHandler.UserID, .Reference = "Count"}}, gtypConnection))
+        Dim typStock = AddStockedProduct(0, "BOLT", 10, "A-01")
+        Dim lPrincipalID As Long = typStock.PrincipalID, lWarehouseID As Long = typStock.WarehouseID, lBinID As Long = typStock.BinIDs(0), lProductID As Long = typStock.ProductID
         Dim lPickJob As Long = DBStructure.clsParamVar.GetID(gtypConnection, "SALES_ORDER_PHYSICAL_STATUS", eSalesOrdPhysicalStatus.PickJobGenerated)
         Dim lSlipID As Long = Insert("INSERT INTO [SalesOrderBulkSlip] ([SlipNumber], [StatusID], [AssignedToID], [WarehouseID]) VALUES ('S1', @Status, @UserID, @WarehouseID)",
                                      New Hashtable From {{"@Status", lPickJob}, {"@UserID", gchlHandler.UserID}, {"@WarehouseID", lWarehouseID}})
@@ -438,14 +414,8 @@ Public Class StandInFormsTests
     Public Sub LabelsVerifiedForAManifest_DespatchItsPickedOrder_WhenTheClientSaysSo()
         Assert.True(gsecSecurity.Login("admin", "admin", False))
         ' Ten in bin A-01; an order of four picked from them, on a consignment on a manifest.
-        Dim lPrincipalID As Long = Insert("INSERT INTO [WMS_Principal] ([CustomerID]) VALUES (0)", Nothing)
-        Dim lWarehouseID As Long = Insert("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES ('WH1', 'WH1')", Nothing)
-        Dim lBinID As Long = Insert("INSERT INTO [WMS_BinLocation] ([Code], [Description], [WarehouseID]) VALUES ('A-01', 'A-01', @WarehouseID)", New Hashtable From {{"@WarehouseID", lWarehouseID}})
-        Dim lProductID As Long = Insert("INSERT INTO [Product] ([Code], [ShortDescription], [LongDescription]) VALUES ('BOLT', 'BOLT', 'BOLT')", Nothing)
-        Assert.True(DBStructure.clsProductWarehouse.InsertWMS_ProdWH(gtypConnection, New cls_WMS_ProdWH With {.ProductID = lProductID, .WarehouseID = lWarehouseID, .PrincipalID = lPrincipalID, .Active = YesNoType.Yes}))
-        Assert.True(DBStructure.clsStockAdjustment.SaveStockAdjustment({New cls_WMS_StockTransaction With {
-            .PrincipalID = lPrincipalID, .WarehouseID = lWarehouseID, .ProductID = lProductID, .BinLocationID = lBinID, .Qty = 10, .TransactionQty = 10,
-            .TransactionType = StockTransType.STOCKADJUST, .TransactionDate = Now, .DocumentDate = Today, .UserID = gchlHandler.UserID, .Reference = "Count"}}, gtypConnection))
+        Dim typStock = AddStockedProduct(0, "BOLT", 10, "A-01")
+        Dim lPrincipalID As Long = typStock.PrincipalID, lWarehouseID As Long = typStock.WarehouseID, lBinID As Long = typStock.BinIDs(0), lProductID As Long = typStock.ProductID
         Dim typOrder As New cls_CustomerOrder With {.OrderNo = "CO1", .PrincipalID = lPrincipalID, .WarehouseID = lWarehouseID, .OrderDate = Today, .DeliveryDate = Today,
             .DateEntered = Now, .LastUpdated = Now, .WasPicked = YesNoType.Yes, .DeliveryRequired = YesNoType.No,
             .OperationalStatusID = DBStructure.clsCustomerOrderPhysicalStatusVariables.GetStatusID(eCustOrdPhysicalStatus.Picked, gtypConnection)}

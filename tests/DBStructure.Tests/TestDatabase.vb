@@ -1,4 +1,6 @@
 Imports Client
+Imports LANTAVIA.Entities
+Imports LANTAVIA.Enums
 
 ''' <summary>
 ''' What the test classes of this project share: the client's start on a new stand-in database of
@@ -37,6 +39,26 @@ Friend Module TestDatabase
     Friend Function ReadLines(ByVal sSQL As String, Optional ByVal sSeparator As String = "|", Optional ByVal htParameters As Hashtable = Nothing) As String()
         Return gtypConnection.dbcConnector.GetDataSet(sSQL, "Table", If(htParameters, New Hashtable)).Tables(0).Rows.Cast(Of DataRow).
             Select(Function(r) String.Join(sSeparator, r.ItemArray.Select(Function(o) If(TypeOf o Is String, o, CStr(CDec(o)))))).ToArray
+    End Function
+
+    ''' <summary>
+    ''' A warehouse WH1 with the bins aBinCodes, a principal (of the debtor lDebtorID, 0 for none) and
+    ''' the product sProductCode kept there, as their screens save them; decQty of it put into the
+    ''' first bin by a stock adjustment (none for 0).
+    ''' </summary>
+    Friend Function AddStockedProduct(ByVal lDebtorID As Long, ByVal sProductCode As String, ByVal decQty As Decimal, ByVal ParamArray aBinCodes() As String) As (PrincipalID As Long, WarehouseID As Long, BinIDs As Long(), ProductID As Long)
+        Dim lPrincipalID As Long = Insert("INSERT INTO [WMS_Principal] ([CustomerID]) VALUES (@DebtorID)", New Hashtable From {{"@DebtorID", lDebtorID}})
+        Dim lWarehouseID As Long = Insert("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES ('WH1', 'WH1')", Nothing)
+        Dim lBinIDs As Long() = aBinCodes.Select(Function(sBin) Insert("INSERT INTO [WMS_BinLocation] ([Code], [Description], [WarehouseID]) VALUES (@Code, @Code, @WarehouseID)",
+                                                                       New Hashtable From {{"@Code", sBin}, {"@WarehouseID", lWarehouseID}})).ToArray
+        Dim lProductID As Long = Insert("INSERT INTO [Product] ([Code], [ShortDescription], [LongDescription]) VALUES (@Code, @Code, @Code)", New Hashtable From {{"@Code", sProductCode}})
+        Assert.True(DBStructure.clsProductWarehouse.InsertWMS_ProdWH(gtypConnection, New cls_WMS_ProdWH With {.ProductID = lProductID, .WarehouseID = lWarehouseID, .PrincipalID = lPrincipalID, .Active = YesNoType.Yes}))
+        If decQty <> 0 Then
+            Assert.True(DBStructure.clsStockAdjustment.SaveStockAdjustment({New cls_WMS_StockTransaction With {
+                .PrincipalID = lPrincipalID, .WarehouseID = lWarehouseID, .ProductID = lProductID, .BinLocationID = lBinIDs(0), .Qty = decQty, .TransactionQty = decQty,
+                .TransactionType = StockTransType.STOCKADJUST, .TransactionDate = Now, .DocumentDate = Today, .UserID = gchlHandler.UserID, .Reference = "Count"}}, gtypConnection))
+        End If
+        Return (lPrincipalID, lWarehouseID, lBinIDs, lProductID)
     End Function
 
 End Module
