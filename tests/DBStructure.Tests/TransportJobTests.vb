@@ -200,7 +200,7 @@ Public Class TransportJobTests
                                                       "Table", New Hashtable From {{"@ID", lManifestID}}).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) CInt(r(0))).ToArray
     End Function
 
-    <Fact(Skip:="Waits for the stand-in to run an UPDATE .. FROM whose target is joined after the first source, with a LEFT JOIN after it (clsTMS_Manifest.3.vb GetSQL_MainManifestContainerLinesToActive, which every SetManifestToInTransit sends)")>
+    <Fact>
     Public Sub Manifest_GoesInTransit_Arrives_AndIsCompleted()
         StartOnNewDatabase("TransportManifestRunTest")
         SetUpCustomerAndCarrier()

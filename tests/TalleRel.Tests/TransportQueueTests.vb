@@ -191,7 +191,7 @@ Public Class TransportQueueTests
 
         Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount("SELECT * FROM [TMS_ManifestLine] WHERE [ManifestID] = " & typManifest.ID) = 0))
     End Sub
-    <Fact(Skip:="Waits for the stand-in to run an UPDATE .. FROM whose target is joined after the first source, with a LEFT JOIN after it (clsTMS_Manifest.3.vb GetSQL_MainManifestContainerLinesToActive, which every SetManifestToInTransit sends)")>
+    <Fact>
     Public Sub ManifestQueue_PutsAManifestInTransit_AsItsDriversHandheldQueuedIt()
         Dim typManifest As cls_TMS_Manifest = Nothing
         BookOntoManifest(e_ManifestType.Line_Haul, typManifest)
