@@ -6152,7 +6152,7 @@ CREATE TABLE [SalesOrder] (
     [OrderLinesTypeID] bigint NOT NULL DEFAULT 0,
     [FreightCost] decimal(18,6) NOT NULL DEFAULT 0,
     [IsTransfer] int NOT NULL DEFAULT 0,
-    [GUID] nvarchar(50) NOT NULL DEFAULT ''
+    [GUID] uniqueidentifier NOT NULL DEFAULT (NEWID())
 )
 GO
 
@@ -6218,6 +6218,7 @@ CREATE TABLE [SalesOrderLine] (
     [ExternalConsignmentReference] nvarchar(255) NOT NULL DEFAULT '',
     [UnitPriceDiscPerc] decimal(18,6) NOT NULL DEFAULT 0,
     [SystemPrice] decimal(18,6) NOT NULL DEFAULT 0,
+    [PromoDiscValue] decimal(18,6) NOT NULL DEFAULT 0,
     [KiloPriced] int NOT NULL DEFAULT 0,
     [TotalWeightEntered] int NOT NULL DEFAULT 0,
     [TotalWeight] decimal(18,6) NOT NULL DEFAULT 0,
@@ -6233,7 +6234,7 @@ CREATE TABLE [SalesOrderLine] (
     [OnCostFreight] float NOT NULL DEFAULT 0,
     [TotalVolume] decimal(18,6) NOT NULL DEFAULT 0,
     [PricingEffectiveID] bigint NOT NULL DEFAULT 0,
-    [GUID] nvarchar(50) NOT NULL DEFAULT '',
+    [GUID] uniqueidentifier NOT NULL DEFAULT (NEWID()),
     [DGClassID] bigint NOT NULL DEFAULT 0,
     [DGSubClassID] bigint NOT NULL DEFAULT 0,
     [DGPackGroupID] bigint NOT NULL DEFAULT 0,

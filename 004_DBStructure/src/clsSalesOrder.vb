@@ -14,7 +14,7 @@ Partial Public Class clsSalesOrder
 #Region "Declarations"
     Private Shared _typDefault As clsDefaultValueVar
     Private Shared _lLockTypeID As Long
-    Private Shared _hstTaxRates As Hashtable
+    Private Shared _hstTaxRates As New Hashtable
 
 #End Region
 

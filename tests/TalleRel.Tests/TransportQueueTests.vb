@@ -383,7 +383,7 @@ Public Class TransportQueueTests
         End With
     End Sub
 
-    <Fact(Skip:="Waits for the sales order lines to load (warehouse): clsSalesOrderLine_Template.vb:492-493 name [SalesorderLine_Template], which the template's case-sensitive Replace misses; the schema's SalesOrderLine lacks PromoDiscValue; Populate_SalesOrder reads a GUID from an empty text")>
+    <Fact>
     Public Sub ServerQueue_RepricesASalesOrderShortPickedOnItsBulkSlip()
         ' Ten in bin A-01; a sales order of five at 2.00 each (not yet priced) on a slip whose pick job is out.
         With Connection.dbcConnector
