@@ -174,6 +174,22 @@ Public Class TransportQueueTests
     End Sub
 
     <Fact>
+    Public Sub SimplePickupsQueue_CancelsAConsignmentTheDriverDidNotPickUp()
+        Dim typManifest As cls_TMS_Manifest = Nothing
+        Dim typConsignment As cls_TMS_Consignment = BookOntoManifest(e_ManifestType.Pickup, typManifest)
+        ' The pickup run is under way to the Sydney depot (not a local run, which the queue completes once its lines are done).
+        Assert.True(Connection.dbcConnector.ExecSQL("UPDATE [TMS_Manifest] SET [ToDepotID] = @Depot WHERE [ID] = @ID", New Hashtable From {{"@Depot", DepotID("QSYD")}, {"@ID", typManifest.ID}}))
+        Assert.True(clsTMS_Manifest.SetManifestLinesTrackingStatusTo(typManifest.ID, e_TrackingStatus.Active, e_TrackingStatus.Ready, e_ManifestType.Pickup, Connection))
+        Assert.True(Connection.dbcConnector.ExecSQL("INSERT INTO [PDA_Pickups] ([ConsignmentID], [ManifestID], [NotPickedUp]) VALUES (@ID, @Manifest, 1)", New Hashtable From {{"@ID", typConsignment.ID}, {"@Manifest", typManifest.ID}}))
+        TurnOn("PROCESS_SIMPLE_PICKUPS")
+
+        Assert.True(New clsServer().ProcessTalleRelTasks())
+
+        Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount("SELECT * FROM [PDA_Pickups]") = 0))
+        Assert.Equal(CInt(eConsignOperStatus.Cancelled), clsParamVar.GetEnum(Connection, "CONSIGN_OPER_STATUS", clsConsignment.GetConsignment(typConsignment.ID, Connection, False, False).PhysicalStatusID))
+    End Sub
+
+    <Fact>
     Public Sub RejectPickupsQueue_TakesARejectedPickupOffItsManifest()
         Dim typManifest As cls_TMS_Manifest = Nothing
         Dim typConsignment As cls_TMS_Consignment = BookOntoManifest(e_ManifestType.Pickup, typManifest)
