@@ -6560,6 +6560,10 @@ INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('SUBCO
 -- eDirectoryType in NumField1); the folder itself is set up on the server's machine.
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DIRECTORY_TYPE', 'CONSIGNMENT_PHOTO', 'Consignment photos', 15)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DIRECTORY_TYPE', 'EVENTSCANNING_PHOTO', 'Event scanning photos', 19)
+-- The results of a receiver's pre-delivery confirmation that a run checks (enumResult).
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PREDELIVERY_CONFIRM_RESULT', '100', 'Complete', 100)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PREDELIVERY_CONFIRM_RESULT', '101', 'Pending', 101)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PREDELIVERY_CONFIRM_RESULT', '102', 'Invalid', 102)
 GO
 
 -- Warehouse: stock, bins, orders

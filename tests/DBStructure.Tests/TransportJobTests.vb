@@ -271,9 +271,6 @@ Public Class TransportJobTests
         Dim lConfirmationID As Long = Exec("INSERT INTO [TMS_PreDeliveryConfirmation] ([ManifestID], [SenderReceiverID]) VALUES (@Manifest, @Receiver)", New Hashtable From {{"@Manifest", typManifest.ID}, {"@Receiver", lReceiverID}})
         Dim sConfirm As String = "INSERT INTO [TMS_PreDeliveryConfirmationLine] ([PreDeliveryConfirmationID], [ReferenceTableID], [ReferenceTableTypeID], [ConfirmResultID], [ConfirmedDeliveryDate], [DateCreated]) " &
                                  "SELECT @Confirmation, @Order, 1, [ID], @Today, @Created FROM [Param] WHERE [Param] = 'PREDELIVERY_CONFIRM_RESULT' AND [NumField1] = @Result"
-        For Each eResult As enumResult In {enumResult.Complete, enumResult.Pending}
-            Exec("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PREDELIVERY_CONFIRM_RESULT', @Result, @Result, @Result)", New Hashtable From {{"@Result", CInt(eResult)}})
-        Next
         Exec(sConfirm, New Hashtable From {{"@Confirmation", lConfirmationID}, {"@Order", lOrderID}, {"@Today", Today}, {"@Created", Now.AddHours(-1)}, {"@Result", CInt(enumResult.Complete)}})
         Assert.True(clsPreDeliveryConfirmation.ValidatePrePickupDelivConfirmation(typManifest.ID, sDocuments, gtypConnection))
         Exec(sConfirm, New Hashtable From {{"@Confirmation", lConfirmationID}, {"@Order", lOrderID}, {"@Today", Today}, {"@Created", Now}, {"@Result", CInt(enumResult.Pending)}})
