@@ -2898,6 +2898,30 @@ INSERT INTO [Param] ([ID], [Param], [Code], [Description], [NumField1]) VALUES (
 SET IDENTITY_INSERT [Param] OFF
 GO
 
+-- The user preference group (USER) that frmUser, frmUserGroup and frmChangePassword read: each
+-- field a Yes/No (DefaultID the YESNO row's ID; an admin turns one on in "Client Preferences",
+-- group USER), all off, as the code takes a field it does not find. SHOW_WAREHOUSE_RESTRICTION
+-- shows a user's warehouse restrictions on frmUser; SHOW_AUTHORISATION_LEVELS, SHOW_SECURITY_LEVEL
+-- and SHOW_DEFAULT_LANGUAGE show those fields; USER_LINKEDTODRIVER hides the driver link and
+-- USER_TOUCHSCREEN a user group's touch screen box; DO_NOT_POPULATE_PASSWORD keeps a user's
+-- stored password from being written; ENFORCE_PASSWORD_STANDARD asks for a standard password.
+INSERT INTO [Param] ([Param], [Code], [Description]) VALUES ('CLIENT_PREFERENCES_GROUPNAME', 'USER', 'Users')
+INSERT INTO [Param] ([Param], [Code], [Description], [TextField1]) VALUES ('CLIENT_PREFERENCES_FIELDS', 'SHOW_WAREHOUSE_RESTRICTION', 'Show warehouse restrictions', 'YESNO')
+INSERT INTO [Param] ([Param], [Code], [Description], [TextField1]) VALUES ('CLIENT_PREFERENCES_FIELDS', 'SHOW_AUTHORISATION_LEVELS', 'Show authorisation levels', 'YESNO')
+INSERT INTO [Param] ([Param], [Code], [Description], [TextField1]) VALUES ('CLIENT_PREFERENCES_FIELDS', 'SHOW_SECURITY_LEVEL', 'Show security level', 'YESNO')
+INSERT INTO [Param] ([Param], [Code], [Description], [TextField1]) VALUES ('CLIENT_PREFERENCES_FIELDS', 'SHOW_DEFAULT_LANGUAGE', 'Show default language', 'YESNO')
+INSERT INTO [Param] ([Param], [Code], [Description], [TextField1]) VALUES ('CLIENT_PREFERENCES_FIELDS', 'USER_LINKEDTODRIVER', 'Hide the link to a driver', 'YESNO')
+INSERT INTO [Param] ([Param], [Code], [Description], [TextField1]) VALUES ('CLIENT_PREFERENCES_FIELDS', 'USER_TOUCHSCREEN', 'Hide touch screen user groups', 'YESNO')
+INSERT INTO [Param] ([Param], [Code], [Description], [TextField1]) VALUES ('CLIENT_PREFERENCES_FIELDS', 'DO_NOT_POPULATE_PASSWORD', 'Do not store passwords', 'YESNO')
+INSERT INTO [Param] ([Param], [Code], [Description], [TextField1]) VALUES ('CLIENT_PREFERENCES_FIELDS', 'ENFORCE_PASSWORD_STANDARD', 'Enforce the password standard', 'YESNO')
+UPDATE [Param] SET [NumField1] = (SELECT [ID] FROM [Param] WHERE [Param] = 'CLIENT_PREFERENCES_GROUPNAME' AND [Code] = 'USER'), [FlagField1] = 0, [FlagField2] = 0, [FlagField3] = 0, [LastUpdated] = GETDATE()
+    WHERE [Param] = 'CLIENT_PREFERENCES_FIELDS' AND [TextField1] = 'YESNO' AND [NumField1] IS NULL
+INSERT INTO [ClientPreferences] ([GroupNameID], [FieldName], [DefaultID], [LastUpdated], [DefaultCode], [DefaultDesc])
+    SELECT [F].[NumField1], [F].[Code], [NO].[ID], GETDATE(), [NO].[Code], [NO].[Description] FROM [Param] AS [F], [Param] AS [NO]
+    WHERE [F].[Param] = 'CLIENT_PREFERENCES_FIELDS' AND [F].[NumField1] = (SELECT [ID] FROM [Param] WHERE [Param] = 'CLIENT_PREFERENCES_GROUPNAME' AND [Code] = 'USER')
+    AND [NO].[Param] = 'YESNO' AND [NO].[NumField1] = 0
+GO
+
 -- The messages the security, pricing and preference screens show (Handler.MLMsg_Handler; %V1%, %V2% are the values the call passes).
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmUser_1', 'The password and the confirmed password are not the same.')
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmUser_2', 'The country entered was not found.')
@@ -2920,11 +2944,11 @@ INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmUserGroup_1', 'Plea
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmUserGroup_2', 'No user group is selected.')
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmUserGroup_3', 'These groups use touch screen access: %V1%')
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmUserGroup_7', 'This user group code is already in use.')
-INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmUerGroup_01', 'Save the changes to this user group?')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmUerGroup_01', 'The changes to this user group are not saved. Close it without saving them?')
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmFunctionGroup_1', 'Please enter a group name.')
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmFunctionGroup_2', 'No function group is selected.')
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmFunctionGroup_7', 'This function group name is already in use.')
-INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmFunctionGroup_8', 'Save the changes to this function group?')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmFunctionGroup_8', 'The changes to this function group are not saved. Close it without saving them?')
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmFunction_1', 'Please select a function first.')
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmFunction_2', 'This function has sub-functions. Remove it and all of them?')
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmFunction_3', 'The functions have been saved.')
@@ -3158,6 +3182,200 @@ INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('RECOR
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('RECORD_LOCK_TYPE', '155', 'Master batch', 155)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('RECORD_LOCK_TYPE', '177', 'Work centre scheduling', 177)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('RECORD_LOCK_TYPE', '246', 'Purchase order cost update', 246)
+GO
+
+-- Pricing (frmPricing, frmPricing_Listing and the pricing classes). The pricing table types
+-- (enumPricingTableType in Code and NumField1; TextField5 its description) that a PRICING_TABLE
+-- row names in its NumField1 (the customer and subcontractor types are seeded with the transport
+-- pricing codes below), the maximum value types of a price (enumMaximumValueType in NumField1;
+-- TextField1 the text the listing shows at the maximum), the pricing types that title the pricing
+-- listing (enumPricingType in Code), one priority per pricing method (EnumPricingMethodPriority
+-- in EnumID), the default tax and the pricing preferences users may set (group PRICING, both No).
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '2', 'Creditor', 2, 'Creditor')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '3', 'Charge zone', 3, 'Charge zone')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '4', 'From depot', 4, 'From depot')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '5', 'To depot', 5, 'To depot')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '7', 'Sender area', 7, 'Sender area')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '8', 'Receiver area', 8, 'Receiver area')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '9', 'From zone', 9, 'From zone')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '10', 'To zone', 10, 'To zone')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '11', 'Product', 11, 'Product')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '12', 'Freight type', 12, 'Freight type')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '13', 'Transport mode', 13, 'Transport mode')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '23', 'Sender', 23, 'Sender')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '24', 'Receiver', 24, 'Receiver')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '25', 'Customer group', 25, 'Customer group')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '14', 'Calculation method', 14, 'Calculation method')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '15', 'Reciprocal pricing', 15, 'Reciprocal pricing')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '16', 'Flat or cumulative', 16, 'Flat or cumulative')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '26', 'Value adding type', 26, 'Value adding type')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '17', 'Principal', 17, 'Principal')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '19', 'Sub contractor zone', 19, 'Sub contractor zone')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '20', 'Bin location type', 20, 'Bin location type')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '21', 'Product group', 21, 'Product group')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '22', 'Package type', 22, 'Package type')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '27', 'Fuel price range', 27, 'Fuel price range')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '28', 'Driver', 28, 'Driver')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '29', 'Warehouse', 29, 'Warehouse')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '30', 'Delivery condition', 30, 'Delivery condition')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '31', 'Inventory product', 31, 'Inventory product')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '32', 'Unit of measure', 32, 'Unit of measure')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '49', 'Product style', 49, 'Product style')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '33', 'Charge item', 33, 'Charge item')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '34', 'Carrier', 34, 'Carrier')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '35', 'Route code', 35, 'Route code')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '36', 'Load type', 36, 'Load type')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '37', 'Vehicle type', 37, 'Vehicle type')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '38', 'Service code', 38, 'Service code')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '39', 'Total cubic range', 39, 'Total cubic range')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '40', 'Charge type', 40, 'Charge type')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '41', 'Product type', 41, 'Product type')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '42', 'Total item range', 42, 'Total item range')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '43', 'Bin class', 43, 'Bin class')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '44', 'Pricing group', 44, 'Pricing group')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '45', 'Sales group', 45, 'Sales group')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '46', 'Subcontractor charge account', 46, 'Subcontractor charge account')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '47', 'Micro lab test', 47, 'Micro lab test')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '48', 'Delivery zone', 48, 'Delivery zone')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '50', 'Incoterms', 50, 'Incoterms')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '51', 'Sales order extra charge', 51, 'Sales order extra charge')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '52', 'Extra charge', 52, 'Extra charge')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '53', 'Oversize dimension', 53, 'Oversize dimension')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '54', 'Pallet type', 54, 'Pallet type')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField1]) VALUES ('PRICING_MAX_VALUE_TYPE', 'INFINITE', 'No maximum', 0, '')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField1]) VALUES ('PRICING_MAX_VALUE_TYPE', 'LIMITED', 'Limited to a maximum', 1, 'Maximum')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField1]) VALUES ('PRICING_MAX_VALUE_TYPE', 'CAPPED', 'Capped at a maximum', 2, 'Cap')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PRICINGCODE_TYPE', '0', 'Transport Pricing', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PRICINGCODE_TYPE', '1', 'Warehouse Pricing', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PRICINGCODE_TYPE', '2', 'Volume Pricing', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PRICINGCODE_TYPE', '3', 'Customer Pricing', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PRICINGCODE_TYPE', '8', 'Customer Retail Pricing', 8)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PRICINGCODE_TYPE', '9', 'Supplier Product Pricing', 9)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PRICINGCODE_TYPE', '10', 'Cost Plus Pricing', 10)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PRICINGCODE_TYPE', '11', 'Lab Test Pricing', 11)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PRICINGCODE_TYPE', '12', 'Service Fees', 12)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PRICINGCODE_TYPE', '100', 'Transport Costing', 100)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PRICINGCODE_TYPE', '101', 'Warehouse Costing', 101)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PRICINGCODE_TYPE', '102', 'Inventory Costing', 102)
+INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID], [LastUpdated]) VALUES ('LIST_PRICE', 'List price', 1, 0, GETDATE())
+INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID], [LastUpdated]) VALUES ('PRICE_LEVEL', 'Product price level', 2, 1, GETDATE())
+INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID], [LastUpdated]) VALUES ('CUSTOMER_PRICE', 'Customer price', 3, 2, GETDATE())
+INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID], [LastUpdated]) VALUES ('SPECIAL_PRICE', 'Special price', 4, 3, GETDATE())
+INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID], [LastUpdated]) VALUES ('VOLUME_PRICE', 'Volume price', 5, 4, GETDATE())
+INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID], [LastUpdated]) VALUES ('CUST_DISC_VOL', 'Customer discount volume', 6, 5, GETDATE())
+INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID], [LastUpdated]) VALUES ('CUST_PROD_VOL', 'Customer product pricing volume', 7, 6, GETDATE())
+INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID], [LastUpdated]) VALUES ('PGROUP_DISC_VOL', 'Pricing group discount volume', 8, 7, GETDATE())
+INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID], [LastUpdated]) VALUES ('PGROUP_PRICE_VOL', 'Pricing group price volume', 9, 8, GETDATE())
+INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID], [LastUpdated]) VALUES ('COST_PLUS_VOL', 'Cost plus price volume', 10, 9, GETDATE())
+INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID], [LastUpdated]) VALUES ('CUST_DISC_AREA_VOL', 'Customer discount area volume', 11, 10, GETDATE())
+INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID], [LastUpdated]) VALUES ('CUST_PROD_AREA_VOL', 'Customer product pricing area volume', 12, 11, GETDATE())
+INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID], [LastUpdated]) VALUES ('PGRP_DISC_AREA_VOL', 'Pricing group discount area volume', 13, 12, GETDATE())
+INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID], [LastUpdated]) VALUES ('PGRP_PRICE_AREA_VOL', 'Pricing group price area volume', 14, 13, GETDATE())
+INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID], [LastUpdated]) VALUES ('GROUP_SPECIAL_PRICE', 'Group special price', 15, 14, GETDATE())
+INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID], [LastUpdated]) VALUES ('GROUP_PCT_DISCOUNT', 'Group percentage discount', 16, 15, GETDATE())
+INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID], [LastUpdated]) VALUES ('PROMOTION_PRICE', 'Promotion price', 17, 16, GETDATE())
+INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID], [LastUpdated]) VALUES ('SALES_ORDER_LINE', 'Sales order line price', 18, 17, GETDATE())
+INSERT INTO [PricingMethodPriority] ([Code], [Description], [Priority], [EnumID], [LastUpdated]) VALUES ('MANUAL_DISCOUNT', 'Manual discount', 19, 18, GETDATE())
+-- The default tax that prices including tax are worked out with (clsTax: the BAS_DEFAULT_TAX row
+-- of code BAS_GST, FlagField1 1, names the TAX row in NumField1; NumField1 of that is its rate).
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TAX', 'GST', 'Goods and services tax', 10)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [FlagField1]) SELECT 'BAS_DEFAULT_TAX', 'BAS_GST', 'Default tax', [ID], 1 FROM [Param] WHERE [Param] = 'TAX' AND [Code] = 'GST'
+INSERT INTO [Param] ([Param], [Code], [Description]) VALUES ('CLIENT_PREFERENCES_GROUPNAME', 'PRICING', 'Pricing')
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField1], [FlagField1], [FlagField2], [FlagField3], [LastUpdated])
+    SELECT 'CLIENT_PREFERENCES_FIELDS', 'SHOW_PRICING_COMMENTS', 'Show the comments of a price', [ID], 'YESNO', 1, 1, 1, GETDATE() FROM [Param] WHERE [Param] = 'CLIENT_PREFERENCES_GROUPNAME' AND [Code] = 'PRICING'
+INSERT INTO [ClientPreferences] ([GroupNameID], [FieldName], [DefaultID], [LastUpdated])
+    SELECT G.[ID], 'SHOW_PRICING_COMMENTS', N.[ID], GETDATE() FROM [Param] AS G, [Param] AS N WHERE G.[Param] = 'CLIENT_PREFERENCES_GROUPNAME' AND G.[Code] = 'PRICING' AND N.[Param] = 'YESNO' AND N.[Code] = 'No'
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField1], [FlagField1], [FlagField2], [FlagField3], [LastUpdated])
+    SELECT 'CLIENT_PREFERENCES_FIELDS', 'SHOW_PRICES_INCLUDING_GST', 'Show price level prices including tax', [ID], 'YESNO', 1, 1, 1, GETDATE() FROM [Param] WHERE [Param] = 'CLIENT_PREFERENCES_GROUPNAME' AND [Code] = 'PRICING'
+INSERT INTO [ClientPreferences] ([GroupNameID], [FieldName], [DefaultID], [LastUpdated])
+    SELECT G.[ID], 'SHOW_PRICES_INCLUDING_GST', N.[ID], GETDATE() FROM [Param] AS G, [Param] AS N WHERE G.[Param] = 'CLIENT_PREFERENCES_GROUPNAME' AND G.[Code] = 'PRICING' AND N.[Param] = 'YESNO' AND N.[Code] = 'No'
+GO
+
+-- The status and type lists the warehouse, manufacturing, sales and purchase order, cash receipt,
+-- chassis, CRM, transport package and GS1 barcode classes look up by their enum value that the
+-- lists above lack: each member of the list's enum, its number in NumField1 and in Code.
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PUT_AWAY_STATUS', '1', 'Pick slip printed', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PUT_AWAY_STATUS', '2', 'Issued', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PUT_AWAY_STATUS', '3', 'Cancelled', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PUT_AWAY_STATUS', '4', 'In progress', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PUT_AWAY_STATUS', '5', 'Complete', 5)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PUT_AWAY_STATUS', '6', 'Not started', 6)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('STOCKTAKE_STATUS', '0', 'Generated', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('STOCKTAKE_STATUS', '1', 'Count sheet printed', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('STOCKTAKE_STATUS', '2', 'Count completed', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('STOCKTAKE_STATUS', '3', 'Entry completed', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('STOCKTAKE_STATUS', '4', 'Updated', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('STOCKTAKE_STATUS', '99', 'Cancelled', 99)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MFG_JOB_STATUS', '7', 'Component allocating', 7)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MFG_JOB_STATUS', '8', 'Waiting for components', 8)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MFG_JOB_STATUS', '9', 'Part picked', 9)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MFG_JOB_STATUS', '10', 'Component in progress', 10)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MFG_JOB_STATUS', '11', 'Part complete', 11)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MFG_PICK_JOB_STATUS', '1', 'Pick generated', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MFG_PICK_JOB_STATUS', '2', 'Issued', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MFG_PICK_JOB_STATUS', '3', 'Work in progress', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MFG_PICK_JOB_STATUS', '4', 'Printed and saved', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('STOCK_MOVEMENT_STATUS', '0', 'Entered', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('STOCK_MOVEMENT_STATUS', '1', 'Pick generated', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('STOCK_MOVEMENT_STATUS', '2', 'Despatched', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('STOCK_MOVEMENT_STATUS', '3', 'Part picked', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('SALES_ORDER_FINANCIAL_STATUS', '1', 'Entered', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('SALES_ORDER_FINANCIAL_STATUS', '2', 'Priced', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('SALES_ORDER_FINANCIAL_STATUS', '3', 'Ready to invoice', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('SALES_ORDER_FINANCIAL_STATUS', '4', 'Pre-invoice', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('SALES_ORDER_FINANCIAL_STATUS', '5', 'Invoiced', 5)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('SALES_ORDER_FINANCIAL_STATUS', '6', 'Cancelled', 6)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('SALES_ORDER_FINANCIAL_STATUS', '7', 'Accepted', 7)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('SALES_ORDER_FINANCIAL_STATUS', '8', 'Non-invoiceable', 8)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('SALES_ORDER_FINANCIAL_STATUS', '9', 'On consignment', 9)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRANSPORT_PACKAGE_STATUS', '1', 'At depot', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRANSPORT_PACKAGE_STATUS', '2', 'Manifested', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRANSPORT_PACKAGE_STATUS', '3', 'In transit', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRANSPORT_PACKAGE_STATUS', '4', 'Deconstructed', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRANSPORT_PACKAGE_STATUS', '5', 'Delivered', 5)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRANSPORT_PACKAGE_STATUS', '6', 'Out for delivery', 6)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRANSPORT_PACKAGE_STATUS', '7', 'Not actually delivered', 7)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRANSPORT_PACKAGE_STATUS', '8', 'Open', 8)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRANSPORT_PACKAGE_STATUS', '9', 'Empty', 9)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRANSPORT_PACKAGE_STATUS', '10', 'Closed', 10)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRANSPORT_PACKAGE_STATUS', '11', 'Collected', 11)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRANSPORT_PACKAGE_STATUS', '12', 'Ready for collection', 12)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRANSPORT_PACKAGE_STATUS', '13', 'Staged', 13)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TRANSPORT_PACKAGE_STATUS', '14', 'Allocated to manifest', 14)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('LANTAVIA_FIELD', '1', 'Product code', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('LANTAVIA_FIELD', '2', 'Serial / batch', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('LANTAVIA_FIELD', '3', 'Use by date', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('LANTAVIA_FIELD', '4', 'Pallet barcode', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('LANTAVIA_FIELD', '5', 'Product barcode', 5)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('LANTAVIA_FIELD', '6', 'Quantity', 6)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('LANTAVIA_FIELD', '7', 'Manufacture date', 7)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DATA_TYPE', '1', 'String', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DATA_TYPE', '2', 'Date', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DATA_TYPE', '3', 'Number', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PURCHASE_ORDER_FIN_STATUS', '1', 'Entered', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PURCHASE_ORDER_FIN_STATUS', '2', 'Priced', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PURCHASE_ORDER_FIN_STATUS', '3', 'Ready to invoice', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PURCHASE_ORDER_FIN_STATUS', '4', 'Pre-invoice', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PURCHASE_ORDER_FIN_STATUS', '5', 'Invoiced', 5)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PURCHASE_ORDER_FIN_STATUS', '6', 'Cancelled', 6)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PURCHASE_COST_UPDATE_STATUS', '1', 'Entered', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PURCHASE_COST_UPDATE_STATUS', '2', 'Updated', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PURCHASE_COST_UPDATE_STATUS', '3', 'Cancelled', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CASH_RECEIPT_STATUS', '0', 'Entered', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CASH_RECEIPT_STATUS', '1', 'Corrected', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CASH_RECEIPT_STATUS', '2', 'Correcting', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CHASSIS_STATUS', '1', 'Credit note', 1)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CHASSIS_STATUS', '2', 'Invoice', 2)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CHASSIS_STATUS', '3', 'In stock', 3)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CHASSIS_STATUS', '4', 'Consignment', 4)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CHASSIS_STATUS', '5', 'On order', 5)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CHASSIS_STATUS', '6', 'Production', 6)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CHASSIS_STATUS', '7', 'Repair', 7)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CHASSIS_STATUS', '8', 'Scrapped', 8)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CHASSIS_STATUS', '9', 'Returned', 9)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CHASSIS_STATUS', '10', 'Void', 10)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CRM_STATUS', '0', 'Open', 0)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CRM_STATUS', '1', 'Closed', 1)
 GO
 
 -- ---------------------------------------------------------------- Grid configurations of the listings and grids the jobs open
@@ -6542,11 +6760,11 @@ INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INTER
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('INTERNAL_PRICING_CODE', '4554', 'Contractor onforwarding minimum', 4554)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '1', 'Customer', 1, 'Customer')
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', '18', 'Subcontractor', 18, 'Subcontractor')
-INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) SELECT 'PRICING_TABLE', 'DEBTOR', 'Customer', [ID] FROM [Param] WHERE [Param] = 'PRICING_TABLE_TYPE_ENUM' AND [Code] = '1'
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) SELECT 'PRICING_TABLE', 'CUSTOMER', 'Customer', [ID] FROM [Param] WHERE [Param] = 'PRICING_TABLE_TYPE_ENUM' AND [Code] = '1'
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) SELECT 'PRICING_TABLE', 'SUBCONTRACTOR', 'Subcontractor', [ID] FROM [Param] WHERE [Param] = 'PRICING_TABLE_TYPE_ENUM' AND [Code] = '18'
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [NumField3], [NumField4], [NumField5], [NumField6], [NumField7], [NumField8], [NumField9], [NumField10], [NumField11], [NumField12], [NumField13], [FlagField1], [FlagField2], [FlagField3], [FlagField4], [FlagField5], [TextField3])
     SELECT 'PRICING_CODE', 'GENERAL', 'General freight', T.[ID], 0, 0, 0, 0, 0, 0, 0, 0, I.[ID], 0, 0, 0, 1, 0, 0, 0, 0, '0' FROM [Param] AS T, [Param] AS I
-    WHERE T.[Param] = 'PRICING_TABLE' AND T.[Code] = 'DEBTOR' AND I.[Param] = 'INTERNAL_PRICING_CODE' AND I.[Code] = '100'
+    WHERE T.[Param] = 'PRICING_TABLE' AND T.[Code] = 'CUSTOMER' AND I.[Param] = 'INTERNAL_PRICING_CODE' AND I.[Code] = '100'
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [NumField3], [NumField4], [NumField5], [NumField6], [NumField7], [NumField8], [NumField9], [NumField10], [NumField11], [NumField12], [NumField13], [FlagField1], [FlagField2], [FlagField3], [FlagField4], [FlagField5], [TextField3])
     SELECT 'PRICING_CODE', 'TRANSPORT_DEFAULT', 'Transport default costing', T.[ID], 0, 0, 0, 0, 0, 0, 0, 0, I.[ID], 0, 0, 0, 1, 0, 0, 0, 0, '100' FROM [Param] AS T, [Param] AS I
     WHERE T.[Param] = 'PRICING_TABLE' AND T.[Code] = 'SUBCONTRACTOR' AND I.[Param] = 'INTERNAL_PRICING_CODE' AND I.[Code] = '4540'
@@ -13127,6 +13345,10 @@ CREATE PROCEDURE [dbo].[PopulateClientPrefDefaultDesc]
 AS
 UPDATE [ClientPreferences] SET [DefaultCode] = ISNULL((SELECT [Code] FROM [Param] WHERE [Param].[ID] = [ClientPreferences].[DefaultID]), ''),
                                [DefaultDesc] = ISNULL((SELECT [Description] FROM [Param] WHERE [Param].[ID] = [ClientPreferences].[DefaultID]), '')
+-- A field whose value is a number (its CLIENT_PREFERENCES_FIELDS row names no list) holds the number itself.
+UPDATE [ClientPreferences] SET [DefaultCode] = CAST([DefaultID] AS nvarchar(20)), [DefaultDesc] = ''
+WHERE EXISTS (SELECT 1 FROM [Param] AS [F] WHERE [F].[Param] = 'CLIENT_PREFERENCES_FIELDS' AND [F].[Code] = [ClientPreferences].[FieldName]
+              AND [F].[NumField1] = [ClientPreferences].[GroupNameID] AND ISNULL([F].[TextField1], '') = '')
 GO
 
 -- An e-mail log's status from its lines' (EMAILLOGDETAIL_STATUS by EnumEmailLogDetailStatus, the
@@ -14101,4 +14323,15 @@ UPDATE [CustomerOrder] SET [OperationalStatusID] = ISNULL((SELECT [ID] FROM [Par
         AND [NumField1] = CASE WHEN [CustomerOrder].[DeliveryRequired] = 1 THEN 9 ELSE 6 END), [OperationalStatusID]),
     [DespatchDate] = GETDATE(), [LastUserID] = @UserID, [LastUpdated] = GETDATE()
 WHERE [ID] = @CustomerOrderID
+GO
+
+-- A UTC time in a time zone's local time (the reverse of clsTimeZone.GetDateInUTC): its offset in
+-- minutes, plus an hour inside one of its daylight saving periods when the zone uses them.
+CREATE FUNCTION [dbo].[ConvertFromUTCDate] (@Date datetime, @TimeZoneID bigint, @Offset int, @DSTUsedFlag int)
+RETURNS datetime
+AS
+BEGIN
+    RETURN DATEADD(minute, @Offset + CASE WHEN @DSTUsedFlag = 1 AND EXISTS (SELECT 1 FROM [TimeZoneDSTDate] WHERE [TimeZoneID] = @TimeZoneID
+        AND [StartDate] <= DATEADD(minute, @Offset, @Date) AND [EndDate] > DATEADD(minute, @Offset, @Date)) THEN 60 ELSE 0 END, @Date)
+END
 GO
