@@ -82,9 +82,9 @@ Public Class TransportQueueTests
         Return clsConsignment.GetConsignment(typConsignment.ID, Connection, False, True)
     End Function
 
-    ''' <summary>Turns the queue's client preference on (Yes).</summary>
+    ''' <summary>Turns the queue's client preference on (Yes), once: a preference is one row.</summary>
     Private Shared Sub TurnOn(ByVal sPreference As String)
-        Assert.True(Connection.dbcConnector.ExecSQL("INSERT INTO [ClientPreferences] ([GroupNameID], [FieldName], [DefaultID]) VALUES (0, @Name, @Yes)",
+        Assert.True(Connection.dbcConnector.ExecSQL("INSERT INTO [ClientPreferences] ([GroupNameID], [FieldName], [DefaultID]) SELECT 0, @Name, @Yes WHERE NOT EXISTS (SELECT * FROM [ClientPreferences] WHERE [FieldName] = @Name)",
                                                     New Hashtable From {{"@Name", sPreference}, {"@Yes", clsYesNoVar.Yes(Connection)}}))
     End Sub
 
