@@ -82,9 +82,9 @@ Public Class TransportQueueTests
         Return clsConsignment.GetConsignment(typConsignment.ID, Connection, False, True)
     End Function
 
-    ''' <summary>Turns the queue's client preference on (Yes).</summary>
+    ''' <summary>Turns the queue's client preference on (Yes), once: a preference is one row.</summary>
     Private Shared Sub TurnOn(ByVal sPreference As String)
-        Assert.True(Connection.dbcConnector.ExecSQL("INSERT INTO [ClientPreferences] ([GroupNameID], [FieldName], [DefaultID]) VALUES (0, @Name, @Yes)",
+        Assert.True(Connection.dbcConnector.ExecSQL("INSERT INTO [ClientPreferences] ([GroupNameID], [FieldName], [DefaultID]) SELECT 0, @Name, @Yes WHERE NOT EXISTS (SELECT * FROM [ClientPreferences] WHERE [FieldName] = @Name)",
                                                     New Hashtable From {{"@Name", sPreference}, {"@Yes", clsYesNoVar.Yes(Connection)}}))
     End Sub
 
@@ -174,6 +174,22 @@ Public Class TransportQueueTests
     End Sub
 
     <Fact>
+    Public Sub SimplePickupsQueue_CancelsAConsignmentTheDriverDidNotPickUp()
+        Dim typManifest As cls_TMS_Manifest = Nothing
+        Dim typConsignment As cls_TMS_Consignment = BookOntoManifest(e_ManifestType.Pickup, typManifest)
+        ' The pickup run is under way to the Sydney depot (not a local run, which the queue completes once its lines are done).
+        Assert.True(Connection.dbcConnector.ExecSQL("UPDATE [TMS_Manifest] SET [ToDepotID] = @Depot WHERE [ID] = @ID", New Hashtable From {{"@Depot", DepotID("QSYD")}, {"@ID", typManifest.ID}}))
+        Assert.True(clsTMS_Manifest.SetManifestLinesTrackingStatusTo(typManifest.ID, e_TrackingStatus.Active, e_TrackingStatus.Ready, e_ManifestType.Pickup, Connection))
+        Assert.True(Connection.dbcConnector.ExecSQL("INSERT INTO [PDA_Pickups] ([ConsignmentID], [ManifestID], [NotPickedUp]) VALUES (@ID, @Manifest, 1)", New Hashtable From {{"@ID", typConsignment.ID}, {"@Manifest", typManifest.ID}}))
+        TurnOn("PROCESS_SIMPLE_PICKUPS")
+
+        Assert.True(New clsServer().ProcessTalleRelTasks())
+
+        Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount("SELECT * FROM [PDA_Pickups]") = 0))
+        Assert.Equal(CInt(eConsignOperStatus.Cancelled), clsParamVar.GetEnum(Connection, "CONSIGN_OPER_STATUS", clsConsignment.GetConsignment(typConsignment.ID, Connection, False, False).PhysicalStatusID))
+    End Sub
+
+    <Fact>
     Public Sub RejectPickupsQueue_TakesARejectedPickupOffItsManifest()
         Dim typManifest As cls_TMS_Manifest = Nothing
         Dim typConsignment As cls_TMS_Consignment = BookOntoManifest(e_ManifestType.Pickup, typManifest)
@@ -191,7 +207,7 @@ Public Class TransportQueueTests
 
         Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount("SELECT * FROM [TMS_ManifestLine] WHERE [ManifestID] = " & typManifest.ID) = 0))
     End Sub
-    <Fact(Skip:="Waits for the stand-in to run an UPDATE .. FROM whose target is joined after the first source, with a LEFT JOIN after it (clsTMS_Manifest.3.vb GetSQL_MainManifestContainerLinesToActive, which every SetManifestToInTransit sends)")>
+    <Fact>
     Public Sub ManifestQueue_PutsAManifestInTransit_AsItsDriversHandheldQueuedIt()
         Dim typManifest As cls_TMS_Manifest = Nothing
         BookOntoManifest(e_ManifestType.Line_Haul, typManifest)
@@ -383,7 +399,7 @@ Public Class TransportQueueTests
         End With
     End Sub
 
-    <Fact(Skip:="Waits for the sales order lines to load (warehouse): clsSalesOrderLine_Template.vb:492-493 name [SalesorderLine_Template], which the template's case-sensitive Replace misses; the schema's SalesOrderLine lacks PromoDiscValue; Populate_SalesOrder reads a GUID from an empty text")>
+    <Fact>
     Public Sub ServerQueue_RepricesASalesOrderShortPickedOnItsBulkSlip()
         ' Ten in bin A-01; a sales order of five at 2.00 each (not yet priced) on a slip whose pick job is out.
         With Connection.dbcConnector
