@@ -6370,7 +6370,7 @@ CREATE TABLE [SalesOrder] (
     [OrderLinesTypeID] bigint NOT NULL DEFAULT 0,
     [FreightCost] decimal(18,6) NOT NULL DEFAULT 0,
     [IsTransfer] int NOT NULL DEFAULT 0,
-    [GUID] nvarchar(50) NOT NULL DEFAULT ''
+    [GUID] uniqueidentifier NOT NULL DEFAULT (NEWID())
 )
 GO
 
@@ -6436,6 +6436,7 @@ CREATE TABLE [SalesOrderLine] (
     [ExternalConsignmentReference] nvarchar(255) NOT NULL DEFAULT '',
     [UnitPriceDiscPerc] decimal(18,6) NOT NULL DEFAULT 0,
     [SystemPrice] decimal(18,6) NOT NULL DEFAULT 0,
+    [PromoDiscValue] decimal(18,6) NOT NULL DEFAULT 0,
     [KiloPriced] int NOT NULL DEFAULT 0,
     [TotalWeightEntered] int NOT NULL DEFAULT 0,
     [TotalWeight] decimal(18,6) NOT NULL DEFAULT 0,
@@ -6451,7 +6452,7 @@ CREATE TABLE [SalesOrderLine] (
     [OnCostFreight] float NOT NULL DEFAULT 0,
     [TotalVolume] decimal(18,6) NOT NULL DEFAULT 0,
     [PricingEffectiveID] bigint NOT NULL DEFAULT 0,
-    [GUID] nvarchar(50) NOT NULL DEFAULT '',
+    [GUID] uniqueidentifier NOT NULL DEFAULT (NEWID()),
     [DGClassID] bigint NOT NULL DEFAULT 0,
     [DGSubClassID] bigint NOT NULL DEFAULT 0,
     [DGPackGroupID] bigint NOT NULL DEFAULT 0,
@@ -6777,6 +6778,10 @@ INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('SUBCO
 -- eDirectoryType in NumField1); the folder itself is set up on the server's machine.
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DIRECTORY_TYPE', 'CONSIGNMENT_PHOTO', 'Consignment photos', 15)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DIRECTORY_TYPE', 'EVENTSCANNING_PHOTO', 'Event scanning photos', 19)
+-- The results of a receiver's pre-delivery confirmation that a run checks (enumResult).
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PREDELIVERY_CONFIRM_RESULT', '100', 'Complete', 100)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PREDELIVERY_CONFIRM_RESULT', '101', 'Pending', 101)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PREDELIVERY_CONFIRM_RESULT', '102', 'Invalid', 102)
 GO
 
 -- Warehouse: stock, bins, orders
