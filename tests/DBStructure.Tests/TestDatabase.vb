@@ -25,7 +25,7 @@ Friend Module TestDatabase
     End Sub
 
     ''' <summary>Runs sSQL with its values; the ID it gave.</summary>
-    Friend Function Insert(ByVal sSQL As String, ByVal htValues As Hashtable) As Long
+    Friend Function Insert(ByVal sSQL As String, Optional ByVal htValues As Hashtable = Nothing) As Long
         Assert.True(gtypConnection.dbcConnector.ExecSQL(sSQL, htValues), "" & gtypConnection.dbcConnector.GetErrorException?.Message)
         Return gtypConnection.dbcConnector.Identity
     End Function

@@ -14,16 +14,7 @@ Public Class TransportJobTests
 
     <Fact>
     Public Sub ArrivedConsignment_IsSplitIntoItems_ThatGoOntoANewNumberedManifest()
-        Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
-        For Each sFile As String In {".sqlite", ".sqlite-wal", ".sqlite-shm"}
-            File.Delete(Path.Combine(Environment.CurrentDirectory, "TransportJobTest" & sFile))
-        Next
-        Dim typServerInfo As New IniFile.cls_ServerInfo
-        typServerInfo.Databases.Add(New IniFile.cls_Database With {.ClientIPAddress = "127.0.0.1", .DatabaseName = "TransportJobTest"})
-        Assert.True(New IniFile.Processor(New CentralHandlerLibrary.Handler("Test", True, 0, False, "", "")).WriteIniFile(typServerInfo))
-        Assert.True(Mod_Start.Initialise())
-        gchlHandler.SuppressMessages = True
-        gchlHandler.GetMessageHistory()
+        StartOnNewDatabase("TransportJobTest")
         Dim typTracking As New clsTrackingParams(gtypConnection)
         Assert.NotEqual(typTracking.ReadyStatusID, typTracking.ScheduledStatusID)
 
@@ -87,32 +78,19 @@ Public Class TransportJobTests
 
     ''' <summary>The client's start on a new database of this name, with no messages shown.</summary>
     Private Shared Sub StartOnNewDatabase(ByVal sDatabase As String)
-        Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
-        For Each sFile As String In {".sqlite", ".sqlite-wal", ".sqlite-shm"}
-            File.Delete(Path.Combine(Environment.CurrentDirectory, sDatabase & sFile))
-        Next
-        Dim typServerInfo As New IniFile.cls_ServerInfo
-        typServerInfo.Databases.Add(New IniFile.cls_Database With {.ClientIPAddress = "127.0.0.1", .DatabaseName = sDatabase})
-        Assert.True(New IniFile.Processor(New CentralHandlerLibrary.Handler("Test", True, 0, False, "", "")).WriteIniFile(typServerInfo))
-        Assert.True(Mod_Start.Initialise())
-        gchlHandler.SuppressMessages = True
+        StartWithNewDatabase(sDatabase)
         gchlHandler.GetMessageHistory()
     End Sub
-
-    Private Shared Function Exec(ByVal sSQL As String, Optional ByVal htbParams As Hashtable = Nothing) As Long
-        Assert.True(gtypConnection.dbcConnector.ExecSQL(sSQL, htbParams), sSQL)
-        Return gtypConnection.dbcConnector.Identity
-    End Function
 
     ''' <summary>
     ''' A price card on the seed's pricing code sCode for the value lValue of its first table: one
     ''' rate a unit (a kilogram, an item) from quantity 0.
     ''' </summary>
     Private Shared Sub AddPriceCard(ByVal sCode As String, ByVal lValue As Long, ByVal decRate As Decimal)
-        Dim lHeaderID As Long = Exec("INSERT INTO [PricingHeader] ([PricingCodeID], [PricingTableID_1]) SELECT [ID], @Value FROM [Param] WHERE [Param] = 'PRICING_CODE' AND [Code] = @Code",
+        Dim lHeaderID As Long = Insert("INSERT INTO [PricingHeader] ([PricingCodeID], [PricingTableID_1]) SELECT [ID], @Value FROM [Param] WHERE [Param] = 'PRICING_CODE' AND [Code] = @Code",
                                      New Hashtable From {{"@Code", sCode}, {"@Value", lValue}})
-        Dim lDateID As Long = Exec("INSERT INTO [PricingEffectiveDate] ([PricingHeaderID], [EffectiveDate]) VALUES (@Header, '2020-01-01')", New Hashtable From {{"@Header", lHeaderID}})
-        Exec("INSERT INTO [PricingQuantityBreak] ([PricingEffectiveDateID], [QtyFrom], [QtyTo], [ValuePerUnit]) VALUES (@Date, 0, 2147483647, @Rate)", New Hashtable From {{"@Date", lDateID}, {"@Rate", decRate}})
+        Dim lDateID As Long = Insert("INSERT INTO [PricingEffectiveDate] ([PricingHeaderID], [EffectiveDate]) VALUES (@Header, '2020-01-01')", New Hashtable From {{"@Header", lHeaderID}})
+        Insert("INSERT INTO [PricingQuantityBreak] ([PricingEffectiveDateID], [QtyFrom], [QtyTo], [ValuePerUnit]) VALUES (@Date, 0, 2147483647, @Rate)", New Hashtable From {{"@Date", lDateID}, {"@Rate", decRate}})
     End Sub
 
     ''' <summary>
@@ -122,14 +100,14 @@ Public Class TransportJobTests
     ''' </summary>
     Private Shared Function SetUpCustomerAndCarrier() As Long
         For Each sDepot As String In {"SYD", "MEL"}
-            Dim lDepotID As Long = Exec("INSERT INTO [TMS_Depot] ([Code], [Name]) VALUES (@Code, @Code)", New Hashtable From {{"@Code", sDepot}})
-            Exec("INSERT INTO [PickupDeliveryArea] ([Code], [Description], [DepotID]) VALUES (@Code, @Code, @DepotID)", New Hashtable From {{"@Code", sDepot}, {"@DepotID", lDepotID}})
+            Dim lDepotID As Long = Insert("INSERT INTO [TMS_Depot] ([Code], [Name]) VALUES (@Code, @Code)", New Hashtable From {{"@Code", sDepot}})
+            Insert("INSERT INTO [PickupDeliveryArea] ([Code], [Description], [DepotID]) VALUES (@Code, @Code, @DepotID)", New Hashtable From {{"@Code", sDepot}, {"@DepotID", lDepotID}})
         Next
-        Dim lTaxID As Long = Exec("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TAX', 'GST', 'Goods and services tax', 10)")
-        Exec("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [FlagField1]) VALUES ('BAS_DEFAULT_TAX', 'BAS_GST', 'Default tax', @Tax, 1)", New Hashtable From {{"@Tax", lTaxID}})
-        Dim lDebtorID As Long = Exec("INSERT INTO [Debtor] ([DebtorNo], [DebtorName]) VALUES ('CUST1', 'First customer')")
-        Dim lCreditorID As Long = Exec("INSERT INTO [Creditor] ([Code], [Name]) VALUES ('CARRIER1', 'First carrier')")
-        Dim lSubcontractorID As Long = Exec("INSERT INTO [TMS_Subcontractor] ([CreditorID], [WebAddress], [CostCalculationMethodPID]) SELECT @Creditor, '', [ID] FROM [Param] WHERE [Param] = 'SUBCON_COST_CALC_METHOD' AND [NumField1] = @Method",
+        Dim lTaxID As Long = Insert("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('TAX', 'GST', 'Goods and services tax', 10)")
+        Insert("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [FlagField1]) VALUES ('BAS_DEFAULT_TAX', 'BAS_GST', 'Default tax', @Tax, 1)", New Hashtable From {{"@Tax", lTaxID}})
+        Dim lDebtorID As Long = Insert("INSERT INTO [Debtor] ([DebtorNo], [DebtorName]) VALUES ('CUST1', 'First customer')")
+        Dim lCreditorID As Long = Insert("INSERT INTO [Creditor] ([Code], [Name]) VALUES ('CARRIER1', 'First carrier')")
+        Dim lSubcontractorID As Long = Insert("INSERT INTO [TMS_Subcontractor] ([CreditorID], [WebAddress], [CostCalculationMethodPID]) SELECT @Creditor, '', [ID] FROM [Param] WHERE [Param] = 'SUBCON_COST_CALC_METHOD' AND [NumField1] = @Method",
                                             New Hashtable From {{"@Creditor", lCreditorID}, {"@Method", CInt(eSubcontractorCostCalculationMethod.PieceRateChargesPlusFreight)}})
         AddPriceCard("GENERAL", lDebtorID, 0.5D)
         AddPriceCard("TRANSPORT_DEFAULT", lSubcontractorID, 5D)
@@ -179,14 +157,14 @@ Public Class TransportJobTests
     ''' </summary>
     Private Shared Function ManifestOf(ByVal typConsignment As cls_TMS_Consignment, ByVal eType As e_ManifestType, ByVal lToDepotID As Long, ByVal lSubcontractorID As Long) As cls_TMS_Manifest
         Dim typTracking As New clsTrackingParams(gtypConnection)
-        Exec("INSERT INTO [TMS_ConsignmentPlanning] ([ConsignmentID], [CNItemLineID], [LocationReferenceTypeID], [LocationReferenceID], [StatusID], [InActualFlag], [LastMovementDate]) VALUES (@ID, 0, @DepotType, 1, @AtDepot, 1, @Date)",
+        Insert("INSERT INTO [TMS_ConsignmentPlanning] ([ConsignmentID], [CNItemLineID], [LocationReferenceTypeID], [LocationReferenceID], [StatusID], [InActualFlag], [LastMovementDate]) VALUES (@ID, 0, @DepotType, 1, @AtDepot, 1, @Date)",
              New Hashtable From {{"@ID", typConsignment.ID}, {"@DepotType", typTracking.DepotLocationID}, {"@Date", Now}, {"@AtDepot", clsParamVar.GetID(gtypConnection, "TRACKING_STATUS", e_TrackingStatus.eAtDepot)}})
         Assert.True(clsConsignmentPlanning.SplitConsignment(typConsignment.ID, False, gtypConnection))
         Dim typManifest As New cls_TMS_Manifest With {.FromDepotID = 1, ._FromDepotCode = "SYD", .ToDepotID = lToDepotID, .DateEntered = Today, .EstStartDateTime = Today, .EstFinishDateTime = Today.AddDays(1), .SubcontractorID = lSubcontractorID,
-                                                      .VehicleTypeID = Exec("INSERT INTO [TMS_VehicleType] ([Code], [Description]) VALUES ('RIGID', 'Rigid truck')"),
+                                                      .VehicleTypeID = Insert("INSERT INTO [TMS_VehicleType] ([Code], [Description]) VALUES ('RIGID', 'Rigid truck')"),
                                                       .StatusID = clsParamVar.GetID(gtypConnection, "MANIFEST_STATUS", e_ManifestStatus.NEW_MANIFEST)}
         Assert.True(clsTMS_Manifest.InsertTMS_Manifest(typManifest, gtypConnection))
-        Exec("INSERT INTO [TMS_ManifestFleet] ([FleetID], [ManifestID]) SELECT @Fleet, @ID", New Hashtable From {{"@ID", typManifest.ID}, {"@Fleet", Exec("INSERT INTO [Fleet] ([FleetNo], [FleetStatusID]) VALUES ('TRUCK' || @ID, @Available)",
+        Insert("INSERT INTO [TMS_ManifestFleet] ([FleetID], [ManifestID]) SELECT @Fleet, @ID", New Hashtable From {{"@ID", typManifest.ID}, {"@Fleet", Insert("INSERT INTO [Fleet] ([FleetNo], [FleetStatusID]) VALUES ('TRUCK' || @ID, @Available)",
              New Hashtable From {{"@ID", typManifest.ID}, {"@Available", clsParamVar.GetID(gtypConnection, "VEHICLE_STATUS", eFleetStatus.Available)}})}})
         Dim lstPlanningIDs As List(Of Long) = gtypConnection.dbcConnector.GetDataSet("SELECT [ID] FROM [TMS_ConsignmentPlanning] WHERE [ConsignmentID] = @ID AND [InActualFlag] = 1 AND [CNItemLineID] > 0", "Table",
                                                                                      New Hashtable From {{"@ID", typConsignment.ID}}).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) CLng(r("ID"))).ToList
@@ -233,7 +211,8 @@ Public Class TransportJobTests
         Assert.Equal({CInt(e_TrackingStatus.Active), CInt(e_TrackingStatus.NotDelivered), CInt(e_TrackingStatus.NotDelivered), CInt(e_TrackingStatus.NotDelivered)}, LineStatuses(typRunsheet.ID))
         ' The line's next leg: a new planning record proposed at the run's depot, which the batch found through the INSERT's OUTPUT.
         Assert.Equal(1, gtypConnection.dbcConnector.GetDataSet("SELECT * FROM [TMS_ConsignmentPlanning] AS P INNER JOIN [TMS_ManifestLine] AS L ON L.[NextPlanningID] = P.[ID] " &
-                                                               "WHERE L.[ID] = " & lLineID & " AND P.[LocationReferenceID] = 1 AND P.[InProposedFlag] = 1 AND P.[CNItemLineID] = L.[CNItemLineID]").Tables(0).Rows.Count)
+                                                               "WHERE L.[ID] = @Line AND P.[LocationReferenceID] = 1 AND P.[InProposedFlag] = 1 AND P.[CNItemLineID] = L.[CNItemLineID]",
+                                                               "Table", New Hashtable From {{"@Line", lLineID}}).Tables(0).Rows.Count)
         Dim sMessages As String = gchlHandler.GetMessageHistory()
         Assert.True(sMessages = "", sMessages)
     End Sub
@@ -259,21 +238,21 @@ Public Class TransportJobTests
         Dim typConsignment As cls_TMS_Consignment = BookTwoLines()
         Dim typManifest As cls_TMS_Manifest = ManifestOf(typConsignment, e_ManifestType.Consignment, 1, 0)
         ' The receiver confirms deliveries in advance; the consignment carries customer order SO1.
-        Dim lReceiverID As Long = Exec("INSERT INTO [SenderReceiver] ([Code], [Name], [PreDeliveryConfirmation]) VALUES ('RCV1', 'Receiver', 1)")
-        Dim lOrderID As Long = Exec("INSERT INTO [CustomerOrder] ([OrderNo], [BackOrderNo]) VALUES ('SO1', '0')")
-        Exec("UPDATE [TMS_CNItemLine] SET [CustomerOrderLineID] = @Line", New Hashtable From {{"@Line", Exec("INSERT INTO [CustomerOrderLine] ([CustomerOrderID]) VALUES (@Order)", New Hashtable From {{"@Order", lOrderID}})}})
-        Exec("UPDATE [TMS_Consignment] SET [ReceiverID] = @Receiver", New Hashtable From {{"@Receiver", lReceiverID}})
+        Dim lReceiverID As Long = Insert("INSERT INTO [SenderReceiver] ([Code], [Name], [PreDeliveryConfirmation]) VALUES ('RCV1', 'Receiver', 1)")
+        Dim lOrderID As Long = Insert("INSERT INTO [CustomerOrder] ([OrderNo], [BackOrderNo]) VALUES ('SO1', '0')")
+        Insert("UPDATE [TMS_CNItemLine] SET [CustomerOrderLineID] = @Line", New Hashtable From {{"@Line", Insert("INSERT INTO [CustomerOrderLine] ([CustomerOrderID]) VALUES (@Order)", New Hashtable From {{"@Order", lOrderID}})}})
+        Insert("UPDATE [TMS_Consignment] SET [ReceiverID] = @Receiver", New Hashtable From {{"@Receiver", lReceiverID}})
         Dim sDocuments As String = ""
         Assert.False(clsPreDeliveryConfirmation.ValidatePrePickupDelivConfirmation(typManifest.ID, sDocuments, gtypConnection))
         Assert.Equal(typConsignment.Consignment_Number & vbTab & "Cust. Order" & vbTab & "SO1-0" & vbNewLine, sDocuments)
 
         ' A completed confirmation for a date in the run's range, then a later one still pending: the later one counts.
-        Dim lConfirmationID As Long = Exec("INSERT INTO [TMS_PreDeliveryConfirmation] ([ManifestID], [SenderReceiverID]) VALUES (@Manifest, @Receiver)", New Hashtable From {{"@Manifest", typManifest.ID}, {"@Receiver", lReceiverID}})
+        Dim lConfirmationID As Long = Insert("INSERT INTO [TMS_PreDeliveryConfirmation] ([ManifestID], [SenderReceiverID]) VALUES (@Manifest, @Receiver)", New Hashtable From {{"@Manifest", typManifest.ID}, {"@Receiver", lReceiverID}})
         Dim sConfirm As String = "INSERT INTO [TMS_PreDeliveryConfirmationLine] ([PreDeliveryConfirmationID], [ReferenceTableID], [ReferenceTableTypeID], [ConfirmResultID], [ConfirmedDeliveryDate], [DateCreated]) " &
                                  "SELECT @Confirmation, @Order, 1, [ID], @Today, @Created FROM [Param] WHERE [Param] = 'PREDELIVERY_CONFIRM_RESULT' AND [NumField1] = @Result"
-        Exec(sConfirm, New Hashtable From {{"@Confirmation", lConfirmationID}, {"@Order", lOrderID}, {"@Today", Today}, {"@Created", Now.AddHours(-1)}, {"@Result", CInt(enumResult.Complete)}})
+        Insert(sConfirm, New Hashtable From {{"@Confirmation", lConfirmationID}, {"@Order", lOrderID}, {"@Today", Today}, {"@Created", Now.AddHours(-1)}, {"@Result", CInt(enumResult.Complete)}})
         Assert.True(clsPreDeliveryConfirmation.ValidatePrePickupDelivConfirmation(typManifest.ID, sDocuments, gtypConnection))
-        Exec(sConfirm, New Hashtable From {{"@Confirmation", lConfirmationID}, {"@Order", lOrderID}, {"@Today", Today}, {"@Created", Now}, {"@Result", CInt(enumResult.Pending)}})
+        Insert(sConfirm, New Hashtable From {{"@Confirmation", lConfirmationID}, {"@Order", lOrderID}, {"@Today", Today}, {"@Created", Now}, {"@Result", CInt(enumResult.Pending)}})
         Assert.False(clsPreDeliveryConfirmation.ValidatePrePickupDelivConfirmation(typManifest.ID, sDocuments, gtypConnection))
     End Sub
 
@@ -282,7 +261,7 @@ Public Class TransportJobTests
         StartOnNewDatabase("TransportCarrierTest")
         Dim lSubcontractorID As Long = SetUpCustomerAndCarrier()
         Assert.Equal(YesNoType.No, clsSubcontractor.GetSubcontractor(lSubcontractorID, gtypConnection).PostagePaid)
-        Exec("UPDATE [TMS_Subcontractor] SET [PostagePaid] = 1")
+        Insert("UPDATE [TMS_Subcontractor] SET [PostagePaid] = 1")
         Assert.Equal(YesNoType.Yes, clsSubcontractor.GetSubcontractor(lSubcontractorID, gtypConnection).PostagePaid)
     End Sub
 
@@ -305,7 +284,7 @@ Public Class TransportJobTests
         Dim typConsignment As cls_TMS_Consignment = BookTwoLines()
 
         Assert.True(clsTMSPOP.InsertTMS_POP(New cls_TMSPOP With {.ConsignmentID = typConsignment.ID, .ReasonNote = "Picked up at the dock", .DateTime = Now, .DateArrived = Now}, gtypConnection))
-        Assert.Equal("Picked up at the dock", gtypConnection.dbcConnector.GetDataSet("SELECT [ReasonNote] FROM [TMS_POP] WHERE [ConsignmentID] = " & typConsignment.ID).Tables(0).Rows(0)(0))
+        Assert.Equal("Picked up at the dock", Scalar("SELECT [ReasonNote] FROM [TMS_POP] WHERE [ConsignmentID] = @ID", New Hashtable From {{"@ID", typConsignment.ID}}))
 
         ' The class's own check refuses an empty reason note: nothing is written and the save fails.
         Assert.False(clsTMSPOP.InsertTMS_POP(New cls_TMSPOP With {.ConsignmentID = typConsignment.ID, .DateTime = Now}, gtypConnection))

@@ -89,7 +89,7 @@ Public Class ServerTests
         Assert.Throws(Of SocketException)(Sub() Call New TcpClient("127.0.0.1", cUserControlPort).Close())
     End Sub
 
-    Private Class ServiceUnderTest
+    Friend Class ServiceUnderTest
         Inherits clsService
         Friend Sub StartAsServiceManagerDoes()
             OnStart(Nothing)

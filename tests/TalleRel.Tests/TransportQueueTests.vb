@@ -17,9 +17,7 @@ Public Class TransportQueueTests
     Private Shared _lDebtorID As Long
 
     Public Sub New()
-        ServerTests.Prepare()
-        Assert.True(Client.Mod_Start.Initialise())
-        Client.Mod_Start.gchlHandler.SuppressMessages = True
+        ServerTests.StartClient(False)
         Client.Mod_Start.gchlHandler.GetMessageHistory()
         If Not _bBooked Then
             ' A user's set-up: two depots with their areas and a customer.
@@ -98,16 +96,6 @@ Public Class TransportQueueTests
         Return clsParamVar.GetEnum(Connection, "MANIFEST_STATUS", clsTMS_Manifest.GetTMS_Manifest(lManifestID, Connection).StatusID)
     End Function
 
-    Private Class ServiceUnderTest
-        Inherits clsService
-        Friend Sub StartAsServiceManagerDoes()
-            OnStart(Nothing)
-        End Sub
-        Friend Sub StopAsServiceManagerDoes()
-            OnStop()
-        End Sub
-    End Class
-
     <Fact>
     Public Sub POD_WithAnImage_IsPostedToTheServersWebHost_AndTheConsignmentPODed()
         Dim typManifest As cls_TMS_Manifest = Nothing
@@ -116,7 +104,7 @@ Public Class TransportQueueTests
         Dim sFolder As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "PODImages")
         Assert.True(Connection.dbcConnector.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description], [TextField1]) VALUES ('POD_IMAGE_LOCATION', 'DEFAULT', 'POD images', @Folder)",
                                                     New Hashtable From {{"@Folder", sFolder}}))
-        Dim svcServer As New ServiceUnderTest
+        Dim svcServer As New ServerTests.ServiceUnderTest
         svcServer.StartAsServiceManagerDoes()
         Try
             Dim imgSignature As New Drawing.Bitmap(4, 2)
@@ -132,7 +120,8 @@ Public Class TransportQueueTests
             Assert.Equal(New Drawing.Bitmap(sFile).GetPixel(1, 1).ToArgb, Drawing.Color.Black.ToArgb)
             Dim typRead As cls_TMS_Consignment = clsConsignment.GetConsignment(typConsignment.ID, Connection, False, False)
             Assert.Equal(typPOD.PhysicalStatusID, typRead.PhysicalStatusID)
-            Assert.Equal(1, ServerTests.RowCount("SELECT * FROM [TMS_Consignment] WHERE [ID] = " & typConsignment.ID & " AND [PODImageFilename] = 'POD_" & typConsignment.Consignment_Number & "_1.png'"))
+            Assert.Equal(1, ServerTests.RowCount("SELECT * FROM [TMS_Consignment] WHERE [ID] = @ID AND [PODImageFilename] = @File",
+                                                 New Hashtable From {{"@ID", typConsignment.ID}, {"@File", "POD_" & typConsignment.Consignment_Number & "_1.png"}}))
         Finally
             svcServer.StopAsServiceManagerDoes()
         End Try
@@ -149,12 +138,13 @@ Public Class TransportQueueTests
             Assert.True(.ExecSQL("INSERT INTO [PricingQuantityBreak] ([PricingEffectiveDateID], [QtyFrom], [QtyTo], [ValuePerUnit]) VALUES (@Date, 0, 2147483647, 1.5)", New Hashtable From {{"@Date", .Identity}}))
         End With
         Assert.True(clsConsignment.QueueForReprice(typConsignment.ID, CType(Connection, clsConnectionVars)))
-        Assert.Equal(1, ServerTests.RowCount("SELECT * FROM [ServerQueue] WHERE [ReferenceTypeEnum] = " & CInt(eServerQueueReferenceType.Consignment) & " AND [ActionEnum] = " & CInt(eServerQueueAction.Create)))
+        Assert.Equal(1, ServerTests.RowCount("SELECT * FROM [ServerQueue] WHERE [ReferenceTypeEnum] = @Type AND [ActionEnum] = @Action",
+                                             New Hashtable From {{"@Type", CInt(eServerQueueReferenceType.Consignment)}, {"@Action", CInt(eServerQueueAction.Create)}}))
 
         Assert.True(New clsServer().ProcessTalleRelTasks())
 
         Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount("SELECT * FROM [ServerQueue]") = 0))
-        Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount("SELECT * FROM [TMS_Consignment] WHERE [ID] = " & typConsignment.ID & " AND [SubTotal] = 30") = 1))
+        Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount("SELECT * FROM [TMS_Consignment] WHERE [ID] = @ID AND [SubTotal] = 30", New Hashtable From {{"@ID", typConsignment.ID}}) = 1))
     End Sub
 
     <Fact>
@@ -170,7 +160,7 @@ Public Class TransportQueueTests
 
         Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount("SELECT * FROM [PDA_Pickups]") = 0))
         Dim lPickedUpID As Long = clsParamVar.GetID(Connection, "TRACKING_STATUS", e_TrackingStatus.PickedUp)
-        Assert.Equal(2, ServerTests.RowCount("SELECT * FROM [TMS_ManifestLine] WHERE [ManifestID] = " & typManifest.ID & " AND [LineStatusID] = " & lPickedUpID))
+        Assert.Equal(2, ServerTests.RowCount("SELECT * FROM [TMS_ManifestLine] WHERE [ManifestID] = @Manifest AND [LineStatusID] = @Status", New Hashtable From {{"@Manifest", typManifest.ID}, {"@Status", lPickedUpID}}))
     End Sub
 
     <Fact>
@@ -205,7 +195,7 @@ Public Class TransportQueueTests
 
         Assert.True(New clsServer().ProcessTalleRelTasks())
 
-        Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount("SELECT * FROM [TMS_ManifestLine] WHERE [ManifestID] = " & typManifest.ID) = 0))
+        Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount("SELECT * FROM [TMS_ManifestLine] WHERE [ManifestID] = @Manifest", New Hashtable From {{"@Manifest", typManifest.ID}}) = 0))
     End Sub
     <Fact>
     Public Sub ManifestQueue_PutsAManifestInTransit_AsItsDriversHandheldQueuedIt()
@@ -254,7 +244,7 @@ Public Class TransportQueueTests
 
         Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount("SELECT * FROM [PDA_UpdateQueue]") = 0))
         Assert.True(ServerTests.WaitFor(Function() ManifestStatus(typRunsheet.ID) = e_ManifestStatus.Completed))
-        Assert.Equal(1, ServerTests.RowCount("SELECT * FROM [TMS_POD] WHERE [ReceivedBy] = 'J Smith' AND [SignatureImage] IS NOT NULL AND [ConsignmentID] = " & typConsignment.ID))
+        Assert.Equal(1, ServerTests.RowCount("SELECT * FROM [TMS_POD] WHERE [ReceivedBy] = 'J Smith' AND [SignatureImage] IS NOT NULL AND [ConsignmentID] = @ID", New Hashtable From {{"@ID", typConsignment.ID}}))
         Assert.All(LineStatuses(typRunsheet.ID), Sub(iStatus) Assert.Equal(CInt(e_TrackingStatus.Completed), iStatus))
         Assert.Equal(CInt(eConsignOperStatus.Delivered), clsParamVar.GetEnum(Connection, "CONSIGN_OPER_STATUS", clsConsignment.GetConsignment(typConsignment.ID, Connection, False, False).PhysicalStatusID))
     End Sub
@@ -268,7 +258,7 @@ Public Class TransportQueueTests
         Assert.True(New clsServer().ProcessTalleRelTasks())
 
         Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount("SELECT * FROM [PDA_UpdateQueue]") = 0))
-        Assert.Equal(1, ServerTests.RowCount("SELECT * FROM [TMS_POD] WHERE [PDAUID] = 'PDA2-1' AND [SignatureImage] IS NULL AND [ConsignmentID] = " & typConsignment.ID))
+        Assert.Equal(1, ServerTests.RowCount("SELECT * FROM [TMS_POD] WHERE [PDAUID] = 'PDA2-1' AND [SignatureImage] IS NULL AND [ConsignmentID] = @ID", New Hashtable From {{"@ID", typConsignment.ID}}))
         Assert.Equal({CInt(e_TrackingStatus.Delivered), CInt(e_TrackingStatus.Delivered)}, LineStatuses(typRunsheet.ID))
         Assert.Equal(CInt(eConsignOperStatus.Delivered), clsParamVar.GetEnum(Connection, "CONSIGN_OPER_STATUS", clsConsignment.GetConsignment(typConsignment.ID, Connection, False, False).PhysicalStatusID))
     End Sub
@@ -301,7 +291,7 @@ Public Class TransportQueueTests
         Assert.True(New clsServer().ProcessTalleRelTasks())
 
         Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount("SELECT * FROM [PDA_ConsignmentPalletQueue]") = 0))
-        Assert.Equal(1, ServerTests.RowCount("SELECT * FROM [TMS_ConsignmentPallet] WHERE [QtyIn] = 3 AND [QtyOut] = 1 AND [PalletTransferNo] = 'T1' AND [ConsignmentID] = " & typConsignment.ID))
+        Assert.Equal(1, ServerTests.RowCount("SELECT * FROM [TMS_ConsignmentPallet] WHERE [QtyIn] = 3 AND [QtyOut] = 1 AND [PalletTransferNo] = 'T1' AND [ConsignmentID] = @ID", New Hashtable From {{"@ID", typConsignment.ID}}))
     End Sub
 
     ''' <summary>The folder the server keeps photos of the directory type sType in (a setting of its machine), and a photo's bytes.</summary>
@@ -331,7 +321,7 @@ Public Class TransportQueueTests
         Assert.True(New clsServer().ProcessTalleRelTasks())
 
         Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount("SELECT * FROM [PDA_ConsignmentPhotoQueue]") = 0))
-        Assert.Equal(1, ServerTests.RowCount("SELECT * FROM [TMS_ConsignmentPhotos] WHERE [PDAUID] = 'PH1' AND [FileName] LIKE '%CN_PHOTO_1.jpeg' AND [ConsignmentID] = " & typConsignment.ID))
+        Assert.Equal(1, ServerTests.RowCount("SELECT * FROM [TMS_ConsignmentPhotos] WHERE [PDAUID] = 'PH1' AND [FileName] LIKE '%CN_PHOTO_1.jpeg' AND [ConsignmentID] = @ID", New Hashtable From {{"@ID", typConsignment.ID}}))
         ' The image is written where the row says (GDI+ under Mono takes the code's backslash into the file's name).
         Assert.NotEmpty(Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*CN_PHOTO_1.jpeg", SearchOption.AllDirectories))
     End Sub
@@ -353,7 +343,7 @@ Public Class TransportQueueTests
         Assert.True(New clsServer().ProcessTalleRelTasks())
 
         Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount("SELECT * FROM [PDA_EventScanningPhotoQueue]") = 0))
-        Assert.Equal(1, ServerTests.RowCount("SELECT * FROM [EventScanningPhotos] WHERE [PDAUID] = 'EV1' AND [Barcode] = '" & sBarcode & "' AND [FileName] LIKE '%EV_PHOTO_1.jpeg'"))
+        Assert.Equal(1, ServerTests.RowCount("SELECT * FROM [EventScanningPhotos] WHERE [PDAUID] = 'EV1' AND [Barcode] = @Barcode AND [FileName] LIKE '%EV_PHOTO_1.jpeg'", New Hashtable From {{"@Barcode", sBarcode}}))
         ' The image is written where the row says (GDI+ under Mono takes the code's backslash into the file's name).
         Assert.NotEmpty(Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*EV_PHOTO_1.jpeg", SearchOption.AllDirectories))
     End Sub
@@ -377,8 +367,8 @@ Public Class TransportQueueTests
         Assert.True(New clsServer().ProcessTalleRelTasks())
 
         Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount("SELECT * FROM [PDA_RepickQueue]") = 0))
-        Assert.Equal(1, ServerTests.RowCount("SELECT * FROM [CustomerOrderBatchDetail] WHERE [CustomerOrderID] = " & lOrderID & " AND [ProdWHBatchBinID] = " & lFreeBinID))
-        Assert.Equal(2, ServerTests.RowCount("SELECT * FROM [WMS_ProdWHBatchBin] WHERE (ID = " & lShortBinID & " AND [ReservedQty] = 0) OR (ID = " & lFreeBinID & " AND [ReservedQty] = 5)"))
+        Assert.Equal(1, ServerTests.RowCount("SELECT * FROM [CustomerOrderBatchDetail] WHERE [CustomerOrderID] = @Order AND [ProdWHBatchBinID] = @Free", New Hashtable From {{"@Order", lOrderID}, {"@Free", lFreeBinID}}))
+        Assert.Equal(2, ServerTests.RowCount("SELECT * FROM [WMS_ProdWHBatchBin] WHERE (ID = @Short AND [ReservedQty] = 0) OR (ID = @Free AND [ReservedQty] = 5)", New Hashtable From {{"@Short", lShortBinID}, {"@Free", lFreeBinID}}))
     End Sub
 
     <Fact>
@@ -395,7 +385,7 @@ Public Class TransportQueueTests
                 typScheduler.ProcessMELNEREXSchedule(0)
             End Using
 
-            Assert.Equal(1, ServerTests.RowCount("SELECT * FROM [TaskSchedule] WHERE [DateLastRun] IS NOT NULL AND [DateLastRunCompleted] IS NOT NULL AND [ID] = " & lScheduleID))
+            Assert.Equal(1, ServerTests.RowCount("SELECT * FROM [TaskSchedule] WHERE [DateLastRun] IS NOT NULL AND [DateLastRunCompleted] IS NOT NULL AND [ID] = @ID", New Hashtable From {{"@ID", lScheduleID}}))
         End With
     End Sub
 
@@ -435,7 +425,7 @@ Public Class TransportQueueTests
             Assert.True(New clsServer().ProcessTalleRelTasks())
 
             Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount("SELECT * FROM [ServerQueue]") = 0))
-            Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount("SELECT * FROM [SalesOrderLine] WHERE [QtyShipped] = 3 AND [LineExtension] = 10 AND [SalesOrderID] = " & lOrderID) = 1))
+            Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount("SELECT * FROM [SalesOrderLine] WHERE [QtyShipped] = 3 AND [LineExtension] = 10 AND [SalesOrderID] = @Order", New Hashtable From {{"@Order", lOrderID}}) = 1))
         End With
     End Sub
 End Class
