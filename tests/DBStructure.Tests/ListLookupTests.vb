@@ -55,17 +55,12 @@ Public Class ListLookupTests
             .OperationalStatusID = clsParamVar.GetID(gtypConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.OpenOriginal),
             .FinancialStatusID = clsParamVar.GetID(gtypConnection, "CUSTOMER_ORDER_FINANCIAL_STATUS", eCustOrdFinancialStatus.Entered)}
         typOrder.CustomerOrderLines.Add(New cls_CustomerOrderLine With {.LineNumber = "1", .ProductID = lProductID, .QtyOrdered = 4, .SOHQuantity = 4})
-        With gtypConnection.dbcConnector
-            Assert.True(.BeginTransaction())
-            Assert.True(.ExecTransaction(clsCustomerOrder.GetSQL_Insert_CustomerOrder(typOrder, gtypConnection)))
-            typOrder.ID = .Identity
-            Assert.True(clsCustomerOrder.UpdateCustomerOrder(typOrder, False, False, gtypConnection, Nothing, True))
-            Assert.True(clsCustomerOrderBatchDetail.SaveCustomerOrderBatchDetais(New List(Of cls_CustomerOrderBatchDetail) From {New cls_CustomerOrderBatchDetail With {
-                .CustomerOrderID = typOrder.ID, .CustomerOrderLineID = typOrder.CustomerOrderLines(0).ID, .ProductID = lProductID, .QtyOrdered = 4, .SOHQtyOrdered = 4,
-                .QtyShipped = 4, .SOHQtyShipped = 4, .ProdWHBatchBinID = CLng(gtypConnection.dbcConnector.GetDataSet("SELECT [ID] FROM [WMS_ProdWHBatchBin]").Tables(0).Rows(0)(0))}}, gtypConnection))
-            Assert.True(.ExecTransaction(clsCustomerOrderLine.GetSQL_ReApplyCommittments(typOrder.ID, gtypConnection, True, False, 0)), "" & .GetErrorException?.Message)
-            Assert.True(.CommitTransaction())
-        End With
+        SaveCustomerOrder(typOrder, Sub()
+                                        Assert.True(clsCustomerOrderBatchDetail.SaveCustomerOrderBatchDetais(New List(Of cls_CustomerOrderBatchDetail) From {New cls_CustomerOrderBatchDetail With {
+                                            .CustomerOrderID = typOrder.ID, .CustomerOrderLineID = typOrder.CustomerOrderLines(0).ID, .ProductID = lProductID, .QtyOrdered = 4, .SOHQtyOrdered = 4,
+                                            .QtyShipped = 4, .SOHQtyShipped = 4, .ProdWHBatchBinID = CLng(gtypConnection.dbcConnector.GetDataSet("SELECT [ID] FROM [WMS_ProdWHBatchBin]").Tables(0).Rows(0)(0))}}, gtypConnection))
+                                        Assert.True(gtypConnection.dbcConnector.ExecTransaction(clsCustomerOrderLine.GetSQL_ReApplyCommittments(typOrder.ID, gtypConnection, True, False, 0)), "" & gtypConnection.dbcConnector.GetErrorException?.Message)
+                                    End Sub)
         Dim fnStock As Func(Of String) = Function() String.Join(":", gtypConnection.dbcConnector.GetDataSet("SELECT [Batch].[CommittedQty], [Bin].[ReservedQty], [Bin].[SOHQty] FROM [WMS_ProdWHBatch] AS [Batch], [WMS_ProdWHBatchBin] AS [Bin]").Tables(0).Rows(0).ItemArray.Select(Function(o) CDec(o)))
         Assert.Equal("4:4:10", fnStock())
 

@@ -146,13 +146,7 @@ Public Class StandInFormsTests
         Dim typOrder As New cls_CustomerOrder With {.OrderNo = "CO1", .CustomerID = lDebtorID, .PrincipalID = lPrincipalID, .WarehouseID = lWarehouseID, .OrderDate = Today, .DeliveryDate = Today,
             .DateEntered = Now, .LastUpdated = Now, .DeliveryRequired = YesNoType.No, .OperationalStatusID = DBStructure.clsCustomerOrderPhysicalStatusVariables.GetStatusID(eCustOrdPhysicalStatus.Unpicked, gtypConnection)}
         typOrder.CustomerOrderLines.Add(New cls_CustomerOrderLine With {.LineNumber = "1", .ProductID = lProductID, .QtyOrdered = 4, .SOHQuantity = 4})
-        With gtypConnection.dbcConnector
-            Assert.True(.BeginTransaction())
-            Assert.True(.ExecTransaction(DBStructure.clsCustomerOrder.GetSQL_Insert_CustomerOrder(typOrder, gtypConnection)))
-            typOrder.ID = .Identity
-            Assert.True(DBStructure.clsCustomerOrder.UpdateCustomerOrder(typOrder, False, False, gtypConnection, Nothing, True))
-            Assert.True(.CommitTransaction())
-        End With
+        SaveCustomerOrder(typOrder)
         Insert("INSERT INTO [ServerCustomerOrderPick] ([CustomerOrderID], [DispatchBinID], [Notes]) VALUES (@OrderID, @DispatchBinID, '')", New Hashtable From {{"@OrderID", typOrder.ID}, {"@DispatchBinID", lBins(2)}})
         Insert("INSERT INTO [ServerCustomerOrderPickBatches] ([CustomerOrderID], [CustomerOrderLineID], [ProductID], [SerialBatch], [BinLocationID], [StockBinLocationID], [GradeID], [NotesID], " &
                "[QtyOrdered], [QtyPicked], [QtyShipped], [PickedFlag], [CreateSerial], [PackageID], [ScannedFlag], [PickUOMPickedQty], [PickUOMShippedQty], [PickProdAltUOMID]) " &
@@ -274,13 +268,7 @@ Public Class StandInFormsTests
             Dim typOrder As New cls_CustomerOrder With {.OrderNo = "CO" & dQty, .PrincipalID = lPrincipalID, .WarehouseID = lWarehouseID, .OrderDate = Today, .DeliveryDate = Today,
                 .DateEntered = Now, .LastUpdated = Now, .DeliveryRequired = YesNoType.No, .OperationalStatusID = lPicking}
             typOrder.CustomerOrderLines.Add(New cls_CustomerOrderLine With {.LineNumber = "1", .ProductID = lProductID, .QtyOrdered = dQty, .SOHQuantity = dQty})
-            With gtypConnection.dbcConnector
-                Assert.True(.BeginTransaction())
-                Assert.True(.ExecTransaction(DBStructure.clsCustomerOrder.GetSQL_Insert_CustomerOrder(typOrder, gtypConnection)))
-                typOrder.ID = .Identity
-                Assert.True(DBStructure.clsCustomerOrder.UpdateCustomerOrder(typOrder, False, False, gtypConnection, Nothing, True))
-                Assert.True(.CommitTransaction())
-            End With
+            SaveCustomerOrder(typOrder)
             Insert("UPDATE [CustomerOrder] SET [BulkPickSlipID] = @SlipID WHERE [ID] = @ID", New Hashtable From {{"@SlipID", lSlipID}, {"@ID", typOrder.ID}})
         Next
 
@@ -420,16 +408,11 @@ Public Class StandInFormsTests
             .DateEntered = Now, .LastUpdated = Now, .WasPicked = YesNoType.Yes, .DeliveryRequired = YesNoType.No,
             .OperationalStatusID = DBStructure.clsCustomerOrderPhysicalStatusVariables.GetStatusID(eCustOrdPhysicalStatus.Picked, gtypConnection)}
         typOrder.CustomerOrderLines.Add(New cls_CustomerOrderLine With {.LineNumber = "1", .ProductID = lProductID, .QtyOrdered = 4, .SOHQuantity = 4, .QtyShipped = 4})
-        With gtypConnection.dbcConnector
-            Assert.True(.BeginTransaction())
-            Assert.True(.ExecTransaction(DBStructure.clsCustomerOrder.GetSQL_Insert_CustomerOrder(typOrder, gtypConnection)))
-            typOrder.ID = .Identity
-            Assert.True(DBStructure.clsCustomerOrder.UpdateCustomerOrder(typOrder, False, False, gtypConnection, Nothing, True))
-            Assert.True(DBStructure.clsCustomerOrderBatchDetail.SaveCustomerOrderBatchDetais(New List(Of cls_CustomerOrderBatchDetail) From {New cls_CustomerOrderBatchDetail With {
-                .CustomerOrderID = typOrder.ID, .CustomerOrderLineID = typOrder.CustomerOrderLines(0).ID, .ProductID = lProductID, .QtyShipped = 4, .SOHQtyShipped = 4, .PickedFlag = YesNoType.Yes,
-                .ProdWHBatchBinID = CLng(gtypConnection.dbcConnector.GetDataSet("SELECT [ID] FROM [WMS_ProdWHBatchBin]").Tables(0).Rows(0)(0))}}, gtypConnection))
-            Assert.True(.CommitTransaction())
-        End With
+        SaveCustomerOrder(typOrder, Sub()
+                                        Assert.True(DBStructure.clsCustomerOrderBatchDetail.SaveCustomerOrderBatchDetais(New List(Of cls_CustomerOrderBatchDetail) From {New cls_CustomerOrderBatchDetail With {
+                                            .CustomerOrderID = typOrder.ID, .CustomerOrderLineID = typOrder.CustomerOrderLines(0).ID, .ProductID = lProductID, .QtyShipped = 4, .SOHQtyShipped = 4, .PickedFlag = YesNoType.Yes,
+                                            .ProdWHBatchBinID = CLng(gtypConnection.dbcConnector.GetDataSet("SELECT [ID] FROM [WMS_ProdWHBatchBin]").Tables(0).Rows(0)(0))}}, gtypConnection))
+                                    End Sub)
         Dim htValues As New Hashtable From {{"@OrderID", typOrder.ID}, {"@LineID", typOrder.CustomerOrderLines(0).ID}, {"@UserID", gchlHandler.UserID},
                                             {"@Yes", DBStructure.clsParamVar.GetID(gtypConnection, "YESNO", YesNoType.Yes)}, {"@Type", CInt(eServerQueueReferenceType.LabelVerification)}}
         htValues("@ConsignmentID") = Insert("INSERT INTO [TMS_Consignment] ([CustomerOrderID]) VALUES (@OrderID)", htValues)

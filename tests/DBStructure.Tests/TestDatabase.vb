@@ -61,4 +61,19 @@ Friend Module TestDatabase
         Return (lPrincipalID, lWarehouseID, lBinIDs, lProductID)
     End Function
 
+    ''' <summary>
+    ''' A customer order saved as its screen saves it, in one transaction: the header, the order with
+    ''' its lines, then what acnAlso adds (its batch lines, its commitments); typOrder takes its ID.
+    ''' </summary>
+    Friend Sub SaveCustomerOrder(ByVal typOrder As cls_CustomerOrder, Optional ByVal acnAlso As Action = Nothing)
+        With gtypConnection.dbcConnector
+            Assert.True(.BeginTransaction())
+            Assert.True(.ExecTransaction(DBStructure.clsCustomerOrder.GetSQL_Insert_CustomerOrder(typOrder, gtypConnection)), "" & .GetErrorException?.Message)
+            typOrder.ID = .Identity
+            Assert.True(DBStructure.clsCustomerOrder.UpdateCustomerOrder(typOrder, False, False, gtypConnection, Nothing, True), "" & .GetErrorException?.Message)
+            If acnAlso IsNot Nothing Then acnAlso()
+            Assert.True(.CommitTransaction())
+        End With
+    End Sub
+
 End Module

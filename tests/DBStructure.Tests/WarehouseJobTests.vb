@@ -61,16 +61,13 @@ Public Class WarehouseJobTests
         For iLine As Integer = 0 To aryPicks.Length - 1
             typOrder.CustomerOrderLines.Add(New cls_CustomerOrderLine With {.LineNumber = CStr(iLine + 1), .ProductID = _lProductID, .QtyOrdered = aryPicks(iLine).dQty, .SOHQuantity = aryPicks(iLine).dQty, .QtyShipped = aryPicks(iLine).dQty})
         Next
+        SaveCustomerOrder(typOrder, Sub()
+                                        Assert.True(DBStructure.clsCustomerOrderBatchDetail.SaveCustomerOrderBatchDetais(aryPicks.Select(Function(typPick, iLine) New cls_CustomerOrderBatchDetail With {
+                                            .CustomerOrderID = typOrder.ID, .CustomerOrderLineID = typOrder.CustomerOrderLines(iLine).ID, .ProductID = _lProductID,
+                                            .ProdWHBatchBinID = CLng(Scalar("SELECT [ID] FROM [WMS_ProdWHBatchBin] WHERE [BinLocationID] = @BinID", New Hashtable From {{"@BinID", If(typPick.lBinID = 0, _lBinID, typPick.lBinID)}})),
+                                            .QtyOrdered = CDec(typPick.dQty), .SOHQtyOrdered = CDec(typPick.dQty), .QtyPicked = typPick.dQty, .QtyShipped = CDec(typPick.dQty), .SOHQtyShipped = CDec(typPick.dQty), .PickedFlag = YesNoType.Yes}).ToList, gtypConnection))
+                                    End Sub)
         With gtypConnection.dbcConnector
-            Assert.True(.BeginTransaction())
-            Assert.True(.ExecTransaction(DBStructure.clsCustomerOrder.GetSQL_Insert_CustomerOrder(typOrder, gtypConnection)))
-            typOrder.ID = .Identity
-            Assert.True(DBStructure.clsCustomerOrder.UpdateCustomerOrder(typOrder, False, False, gtypConnection, Nothing, True))
-            Assert.True(DBStructure.clsCustomerOrderBatchDetail.SaveCustomerOrderBatchDetais(aryPicks.Select(Function(typPick, iLine) New cls_CustomerOrderBatchDetail With {
-                .CustomerOrderID = typOrder.ID, .CustomerOrderLineID = typOrder.CustomerOrderLines(iLine).ID, .ProductID = _lProductID,
-                .ProdWHBatchBinID = CLng(Scalar("SELECT [ID] FROM [WMS_ProdWHBatchBin] WHERE [BinLocationID] = @BinID", New Hashtable From {{"@BinID", If(typPick.lBinID = 0, _lBinID, typPick.lBinID)}})),
-                .QtyOrdered = CDec(typPick.dQty), .SOHQtyOrdered = CDec(typPick.dQty), .QtyPicked = typPick.dQty, .QtyShipped = CDec(typPick.dQty), .SOHQtyShipped = CDec(typPick.dQty), .PickedFlag = YesNoType.Yes}).ToList, gtypConnection))
-            Assert.True(.CommitTransaction())
             Assert.True(.ExecSQL("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [UserID]) VALUES (@Type, @OrderID, @Action, GETDATE(), @UserID)",
                                  New Hashtable From {{"@Type", CInt(eServerQueueReferenceType.CustomerOrder)}, {"@OrderID", typOrder.ID}, {"@Action", CInt(eServerQueueAction.Despatch)}, {"@UserID", gchlHandler.UserID}}))
         End With
@@ -243,13 +240,8 @@ Public Class WarehouseJobTests
             .OrderDate = Today, .DeliveryDate = Today, .DateEntered = Now, .LastUpdated = Now, .DeliveryRequired = YesNoType.No}
         typOrder.CustomerOrderLines.Add(New cls_CustomerOrderLine With {.LineNumber = "1", .ProductID = _lProductID, .QtyOrdered = 5, .SOHQuantity = 5})
         typOrder.CustomerOrderLines.Add(New cls_CustomerOrderLine With {.LineNumber = "2", .ProductID = _lProductID, .QtyOrdered = 3, .SOHQuantity = 3})
+        SaveCustomerOrder(typOrder)
         With gtypConnection.dbcConnector
-            Assert.True(.BeginTransaction())
-            Assert.True(.ExecTransaction(DBStructure.clsCustomerOrder.GetSQL_Insert_CustomerOrder(typOrder, gtypConnection)), Why())
-            typOrder.ID = .Identity
-            Assert.True(DBStructure.clsCustomerOrder.UpdateCustomerOrder(typOrder, False, False, gtypConnection, Nothing, True), Why())
-            Assert.True(.CommitTransaction())
-
             ' Picked on a handheld from the two bins into the despatch bin, then despatched, each by the server's queue.
             Assert.True(.ExecSQL("INSERT INTO [ServerCustomerOrderPick] ([CustomerOrderID], [DispatchBinID], [Notes]) VALUES (@ID, @DespatchBinID, '')", New Hashtable From {{"@ID", typOrder.ID}, {"@DespatchBinID", lDespatchBin}}))
             For Each typPick In {(typOrder.CustomerOrderLines(0), _lBinID), (typOrder.CustomerOrderLines(1), lBin2)}
@@ -284,18 +276,13 @@ Public Class WarehouseJobTests
             .FinancialStatusID = DBStructure.clsParamVar.GetID(gtypConnection, "CUSTOMER_ORDER_FINANCIAL_STATUS", eCustOrdFinancialStatus.Entered, ReturnTypes.NumField1, False)}
         typOrder.CustomerOrderLines.Add(New cls_CustomerOrderLine With {.LineNumber = "1", .ProductID = _lProductID, .QtyOrdered = 4, .SOHQuantity = 4, .QtyShipped = 4})
         ' Saved and allocated: four of the bin's stock committed and reserved for it.
-        With gtypConnection.dbcConnector
-            Assert.True(.BeginTransaction())
-            Assert.True(.ExecTransaction(DBStructure.clsCustomerOrder.GetSQL_Insert_CustomerOrder(typOrder, gtypConnection)), Why())
-            typOrder.ID = .Identity
-            Assert.True(DBStructure.clsCustomerOrder.UpdateCustomerOrder(typOrder, False, False, gtypConnection, Nothing, True), Why())
-            Assert.True(DBStructure.clsCustomerOrderBatchDetail.SaveCustomerOrderBatchDetais(New List(Of cls_CustomerOrderBatchDetail) From {New cls_CustomerOrderBatchDetail With {
-                .CustomerOrderID = typOrder.ID, .CustomerOrderLineID = typOrder.CustomerOrderLines(0).ID, .ProductID = _lProductID,
-                .ProdWHBatchBinID = CLng(Scalar("SELECT [ID] FROM [WMS_ProdWHBatchBin]")), .SerialBatchID = CLng(Scalar("SELECT [ID] FROM [WMS_ProdWHBatch]")),
-                .QtyOrdered = 4, .SOHQtyOrdered = 4, .QtyShipped = 4, .SOHQtyShipped = 4}}, gtypConnection), Why())
-            Assert.True(.ExecTransaction(DBStructure.clsCustomerOrderLine.GetSQL_ReApplyCommittments(typOrder.ID, gtypConnection, True, False, 0)), Why())
-            Assert.True(.CommitTransaction())
-        End With
+        SaveCustomerOrder(typOrder, Sub()
+                                        Assert.True(DBStructure.clsCustomerOrderBatchDetail.SaveCustomerOrderBatchDetais(New List(Of cls_CustomerOrderBatchDetail) From {New cls_CustomerOrderBatchDetail With {
+                                            .CustomerOrderID = typOrder.ID, .CustomerOrderLineID = typOrder.CustomerOrderLines(0).ID, .ProductID = _lProductID,
+                                            .ProdWHBatchBinID = CLng(Scalar("SELECT [ID] FROM [WMS_ProdWHBatchBin]")), .SerialBatchID = CLng(Scalar("SELECT [ID] FROM [WMS_ProdWHBatch]")),
+                                            .QtyOrdered = 4, .SOHQtyOrdered = 4, .QtyShipped = 4, .SOHQtyShipped = 4}}, gtypConnection), Why())
+                                        Assert.True(gtypConnection.dbcConnector.ExecTransaction(DBStructure.clsCustomerOrderLine.GetSQL_ReApplyCommittments(typOrder.ID, gtypConnection, True, False, 0)), Why())
+                                    End Sub)
         Assert.Equal({4D, 4D}, {CDec(Scalar("SELECT [ReservedQty] FROM [WMS_ProdWHBatchBin]")), CDec(Scalar("SELECT [CommittedQty] FROM [WMS_ProdWHBatch]"))})
 
         ' Cancelled: the order shows it and its stock is free again.
