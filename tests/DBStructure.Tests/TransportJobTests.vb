@@ -7,8 +7,11 @@ Imports LANTAVIA.Enums
 ''' Transport (job 24) on the stand-in: a consignment booked through the program's save, numbered
 ''' and read back, arrives at its depot and is split into its items, which go onto a new linehaul
 ''' manifest; both are read back. A consignment of two lines is priced from its customer's price
-''' card and costed for its carrier on the seed's pricing and costing codes; a proof of pickup is
-''' recorded.
+''' card and costed for its carrier on the seed's pricing and costing codes, and so is a manifest.
+''' A manifest goes in transit, arrives and is completed; an item not delivered goes back in
+''' transit; a customer order's consignment waits for its receiver's confirmation; a booking
+''' reference and a carrier's paid postage are read back; a proof of pickup is recorded, and one
+''' without its reason note refused.
 ''' </summary>
 Public Class TransportJobTests
 
