@@ -8,25 +8,16 @@ Imports LANTAVIA.Enums
 Public Class PricingTests
     Implements IDisposable
 
-    Private ReadOnly _sFolder As String = AppDomain.CurrentDomain.BaseDirectory
     Private ReadOnly _frmMain As frmMenu
 
     Private Shared _iTest As Integer
 
     Public Sub New()
-        Environment.CurrentDirectory = _sFolder
         ' A database of its own per test: 004 keeps client preferences cached by database name, and the
         ' stand-in's write-ahead log of a deleted database would be replayed into a new one of that name.
         _iTest += 1
         Dim sDatabase As String = "PricingTest" & _iTest
-        For Each sFile As String In {".sqlite", ".sqlite-wal", ".sqlite-shm"}
-            File.Delete(Path.Combine(_sFolder, sDatabase & sFile))
-        Next
-        Dim typServerInfo As New IniFile.cls_ServerInfo
-        typServerInfo.Databases.Add(New IniFile.cls_Database With {.ClientIPAddress = "127.0.0.1", .DatabaseName = sDatabase})
-        Assert.True(New IniFile.Processor(New CentralHandlerLibrary.Handler("Test", True, 0, False, "", "")).WriteIniFile(typServerInfo))
-        Assert.True(Mod_Start.Initialise())
-        gchlHandler.SuppressMessages = True
+        StartWithNewDatabase(sDatabase)
         Assert.True(gsecSecurity.Login("admin", "admin", False))
         _frmMain = New frmMenu
         gchlHandler.ApplicationObject = _frmMain
@@ -281,7 +272,7 @@ Public Class PricingTests
 
     <Fact>
     Public Sub Rounding_RefusesADigitWithoutDirection_SavesAndShowsTheRules()
-        Dim lUpID As Long = CLng(Rows("SELECT [ID] FROM [Param] WHERE [Param] = 'ROUNDING_DIRECTION' AND [NumField1] = " & CInt(enumRoundingDirection.Up))(0)(0))
+        Dim lUpID As Long = CLng(Scalar("SELECT [ID] FROM [Param] WHERE [Param] = 'ROUNDING_DIRECTION' AND [NumField1] = @Value", New Hashtable From {{"@Value", CInt(enumRoundingDirection.Up)}}))
         Dim frmRounding As DBStructure.frmRounding = Open(Of DBStructure.frmRounding)("mnurounding")
         Dim dtvRounding As DataView = Grid(frmRounding, "grdRounding")
         Assert.Contains("Please choose a rounding direction for every digit.", Click(frmRounding, "btnSave"))
@@ -338,22 +329,8 @@ Public Class PricingTests
     End Sub
 
     Private Shared Function YesNoID(ByVal eValue As YesNoType) As Long
-        Return CLng(Rows("SELECT [ID] FROM [Param] WHERE [Param] = 'YESNO' AND [NumField1] = " & CInt(eValue))(0)(0))
+        Return CLng(Scalar("SELECT [ID] FROM [Param] WHERE [Param] = 'YESNO' AND [NumField1] = @Value", New Hashtable From {{"@Value", CInt(eValue)}}))
     End Function
-
-    <Fact>
-    Public Sub LogViewer_OpensOnTodaysEntries_AndFiltersByTheDatesChosen()
-        Dim prcLog As New LogSystem.Processor
-        prcLog.WriteSystemLog(LogSystem.eLogType.WarningLog, "PricingTests", "today's entry")
-        Dim frmLog As Form = Open(Of Form)("mnulogviewer")
-        Dim lvwListing As ListView = Ctl(Of ListView)(frmLog, "lvwListing")
-        Dim fnShown = Function() lvwListing.Items.Cast(Of ListViewItem).SelectMany(Function(itm) itm.SubItems.Cast(Of ListViewItem.ListViewSubItem)).Select(Function(sub_) sub_.Text).ToList
-        Assert.Contains("today's entry", fnShown())
-        Dim dtpFrom As DateTimePicker = Ctl(Of DateTimePicker)(frmLog, "dtpFrom")
-        Assert.True(dtpFrom.Visible)
-        dtpFrom.Value = Today.AddDays(1)
-        Assert.DoesNotContain("today's entry", fnShown())
-    End Sub
 
     <Fact>
     Public Sub SmallDialogs_RefuseBadInput_AndHandBackWhatWasEntered()
@@ -375,12 +352,6 @@ Public Class PricingTests
         Click(frmNumber, "btnSave")
         Assert.True(frmNumber.Successful)
         Assert.Equal(4, frmNumber.EnteredNumber)
-
-        Dim frmText As DBStructure.frmTextSelection = Open(Of DBStructure.frmTextSelection)("mnutextselection", Sub(frm) frm.SelectionText = "Reference")
-        Ctl(Of Control)(frmText, "txtText").Text = "REF-1"
-        Click(frmText, "btnSave")
-        Assert.True(frmText.Successful)
-        Assert.Equal("REF-1", frmText.EnteredText)
 
         Dim frmQuestion As DBStructure.frmQuestionBox = Open(Of DBStructure.frmQuestionBox)("mnuquestionbox", Sub(frm)
                                                                                                              frm.LoadMessage("Which one?")

@@ -4,31 +4,20 @@ Imports LANTAVIA.Enums
 
 ''' <summary>
 ''' The SQL forms 004's business classes send that SQL Server accepts, and the database's own
-''' procedures and functions, run on the stand-in through the client's connection: a number
-''' written before a keyword, an UPDATE of a joined alias (in a batch with a table variable and a
-''' cursor), table functions in FROM and CROSS APPLY, procedures on EXEC, and a second connection
-''' while a transaction is open.
+''' procedures and functions, run on the stand-in through the client's connection, each sent by
+''' the business class or server queue whose job needs it: a number written before a keyword, an
+''' UPDATE of a joined alias (in a batch with a table variable and a cursor), table functions in
+''' FROM and CROSS APPLY, procedures on EXEC (the handheld queues' among them), an INSERT without a
+''' column list, a variable set row by row in an UPDATE, the catalog, the data wizard's views and
+''' schedules, dates kept in UTC, and a second connection while a transaction is open.
 ''' </summary>
 Public Class StandInFormsTests
 
     Public Sub New()
-        Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
-        For Each sFile As String In {".sqlite", ".sqlite-wal", ".sqlite-shm"}
-            File.Delete(Path.Combine(Environment.CurrentDirectory, "StandInFormsTest" & sFile))
-        Next
-        Dim typServerInfo As New IniFile.cls_ServerInfo
-        typServerInfo.Databases.Add(New IniFile.cls_Database With {.ClientIPAddress = "127.0.0.1", .DatabaseName = "StandInFormsTest"})
-        Assert.True(New IniFile.Processor(New CentralHandlerLibrary.Handler("Test", True, 0, False, "", "")).WriteIniFile(typServerInfo))
-        Assert.True(Mod_Start.Initialise())
-        gchlHandler.SuppressMessages = True
+        StartWithNewDatabase("StandInFormsTest")
         ' A new database, as a program started on it: no list rows kept from another.
         DBStructure.clsParamVar.Reset(gtypConnection)
     End Sub
-
-    Private Shared Function Insert(ByVal sSQL As String, ByVal htValues As Hashtable) As Long
-        Assert.True(gtypConnection.dbcConnector.ExecSQL(sSQL, htValues), "" & gtypConnection.dbcConnector.GetErrorException?.Message)
-        Return gtypConnection.dbcConnector.Identity
-    End Function
 
     <Fact>
     Public Sub ProductionLineDay_CountsTheDaysScheduleRows_OfItsLineOnly()
@@ -151,26 +140,13 @@ Public Class StandInFormsTests
         Assert.True(gsecSecurity.Login("admin", "admin", False))
         ' Ten in bin A-01 by a stock adjustment; the handheld picks four of them in bin B-01 for dispatch bin DSP.
         Dim lDebtorID As Long = Insert("INSERT INTO [Debtor] ([DebtorNo], [DebtorName]) VALUES ('CUST1', 'Customer One')", Nothing)
-        Dim lPrincipalID As Long = Insert("INSERT INTO [WMS_Principal] ([CustomerID]) VALUES (@DebtorID)", New Hashtable From {{"@DebtorID", lDebtorID}})
-        Dim lWarehouseID As Long = Insert("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES ('WH1', 'WH1')", Nothing)
-        Dim lBins As Long() = {"A-01", "B-01", "DSP"}.Select(Function(sBin) Insert("INSERT INTO [WMS_BinLocation] ([Code], [Description], [WarehouseID]) VALUES (@Code, @Code, @WarehouseID)",
-                                                                                      New Hashtable From {{"@Code", sBin}, {"@WarehouseID", lWarehouseID}})).ToArray
-        Dim lProductID As Long = Insert("INSERT INTO [Product] ([Code], [ShortDescription], [LongDescription]) VALUES ('BOLT', 'BOLT', 'BOLT')", Nothing)
-        Assert.True(DBStructure.clsProductWarehouse.InsertWMS_ProdWH(gtypConnection, New cls_WMS_ProdWH With {.ProductID = lProductID, .WarehouseID = lWarehouseID, .PrincipalID = lPrincipalID, .Active = YesNoType.Yes}))
-        Assert.True(DBStructure.clsStockAdjustment.SaveStockAdjustment({New cls_WMS_StockTransaction With {
-            .PrincipalID = lPrincipalID, .WarehouseID = lWarehouseID, .ProductID = lProductID, .BinLocationID = lBins(0), .Qty = 10, .TransactionQty = 10,
-            .TransactionType = StockTransType.STOCKADJUST, .TransactionDate = Now, .DocumentDate = Today, .UserID = gchlHandler.UserID, .Reference = "Count"}}, gtypConnection))
+        Dim typStock = AddStockedProduct(lDebtorID, "BOLT", 10, "A-01", "B-01", "DSP")
+        Dim lPrincipalID As Long = typStock.PrincipalID, lWarehouseID As Long = typStock.WarehouseID, lBins As Long() = typStock.BinIDs, lProductID As Long = typStock.ProductID
 
         Dim typOrder As New cls_CustomerOrder With {.OrderNo = "CO1", .CustomerID = lDebtorID, .PrincipalID = lPrincipalID, .WarehouseID = lWarehouseID, .OrderDate = Today, .DeliveryDate = Today,
             .DateEntered = Now, .LastUpdated = Now, .DeliveryRequired = YesNoType.No, .OperationalStatusID = DBStructure.clsCustomerOrderPhysicalStatusVariables.GetStatusID(eCustOrdPhysicalStatus.Unpicked, gtypConnection)}
         typOrder.CustomerOrderLines.Add(New cls_CustomerOrderLine With {.LineNumber = "1", .ProductID = lProductID, .QtyOrdered = 4, .SOHQuantity = 4})
-        With gtypConnection.dbcConnector
-            Assert.True(.BeginTransaction())
-            Assert.True(.ExecTransaction(DBStructure.clsCustomerOrder.GetSQL_Insert_CustomerOrder(typOrder, gtypConnection)))
-            typOrder.ID = .Identity
-            Assert.True(DBStructure.clsCustomerOrder.UpdateCustomerOrder(typOrder, False, False, gtypConnection, Nothing, True))
-            Assert.True(.CommitTransaction())
-        End With
+        SaveCustomerOrder(typOrder)
         Insert("INSERT INTO [ServerCustomerOrderPick] ([CustomerOrderID], [DispatchBinID], [Notes]) VALUES (@OrderID, @DispatchBinID, '')", New Hashtable From {{"@OrderID", typOrder.ID}, {"@DispatchBinID", lBins(2)}})
         Insert("INSERT INTO [ServerCustomerOrderPickBatches] ([CustomerOrderID], [CustomerOrderLineID], [ProductID], [SerialBatch], [BinLocationID], [StockBinLocationID], [GradeID], [NotesID], " &
                "[QtyOrdered], [QtyPicked], [QtyShipped], [PickedFlag], [CreateSerial], [PackageID], [ScannedFlag], [PickUOMPickedQty], [PickUOMShippedQty], [PickProdAltUOMID]) " &
@@ -245,11 +221,8 @@ Public Class StandInFormsTests
     <Fact>
     Public Sub StockOrderBookedOnAHandheld_IsMadeWithItsLine_AndItsStockPutOnOrder()
         Assert.True(gsecSecurity.Login("admin", "admin", False))
-        Dim lPrincipalID As Long = Insert("INSERT INTO [WMS_Principal] ([CustomerID]) VALUES (0)", Nothing)
-        Dim lWarehouseID As Long = Insert("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES ('WH1', 'WH1')", Nothing)
-        Dim lBinID As Long = Insert("INSERT INTO [WMS_BinLocation] ([Code], [Description], [WarehouseID]) VALUES ('R-01', 'R-01', @WarehouseID)", New Hashtable From {{"@WarehouseID", lWarehouseID}})
-        Dim lProductID As Long = Insert("INSERT INTO [Product] ([Code], [ShortDescription], [LongDescription]) VALUES ('NUT', 'NUT', 'NUT')", Nothing)
-        Assert.True(DBStructure.clsProductWarehouse.InsertWMS_ProdWH(gtypConnection, New cls_WMS_ProdWH With {.ProductID = lProductID, .WarehouseID = lWarehouseID, .PrincipalID = lPrincipalID, .Active = YesNoType.Yes}))
+        Dim typStock = AddStockedProduct(0, "NUT", 0, "R-01")
+        Dim lPrincipalID As Long = typStock.PrincipalID, lWarehouseID As Long = typStock.WarehouseID, lBinID As Long = typStock.BinIDs(0), lProductID As Long = typStock.ProductID
 
         ' A new order booked on a handheld (its own number 9001): ten of a batch expected in the receipt bin, none received yet.
         Dim htValues As New Hashtable From {{"@PrincipalID", lPrincipalID}, {"@WarehouseID", lWarehouseID}, {"@ProductID", lProductID}, {"@BinID", lBinID},
@@ -261,12 +234,11 @@ Public Class StandInFormsTests
         Insert("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [UserID]) VALUES (@Type, 9001, @Action, GETDATE(), @UserID)", htValues)
         DBStructure.clsServerQueue.ProcessQueue(gtypConnection, Nothing, True)
 
-        Dim fnRows As Func(Of String, String()) = Function(sSQL) gtypConnection.dbcConnector.GetDataSet(sSQL).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(o) If(TypeOf o Is String, o, CDec(o))))).ToArray
-        Assert.Equal(New String() {}, fnRows("SELECT [LastError] FROM [ServerQueue]"))
-        Assert.Equal({DBStructure.clsParamVar.GetID(gtypConnection, "STOCK_ORDER_STATUS", eStockOrderStatus.Transferred) & " Booked"}, fnRows("SELECT [StatusID], [Reference] FROM [StockOrder]"))
-        Assert.Equal({"10 10 0 0"}, fnRows("SELECT [QtyOrdered], [SOHQtyOrdered], [QtyReceived], [SOHQtyReceived] FROM [StockOrderLine]"))
-        Assert.Equal({"10 0 B1 " & lBinID}, fnRows("SELECT [QtyOrdered], [QtyReceived], [SerialBatch], [BinLocationID] FROM [StockOrderBatchDetail] WHERE [StockOrderLineID] = (SELECT [ID] FROM [StockOrderLine])"))
-        Assert.Equal({"10"}, fnRows("SELECT [OnOrderQty] FROM [WMS_ProdWH]"))
+        Assert.Equal(New String() {}, ReadLines("SELECT [LastError] FROM [ServerQueue]", " "))
+        Assert.Equal({DBStructure.clsParamVar.GetID(gtypConnection, "STOCK_ORDER_STATUS", eStockOrderStatus.Transferred) & " Booked"}, ReadLines("SELECT [StatusID], [Reference] FROM [StockOrder]", " "))
+        Assert.Equal({"10 10 0 0"}, ReadLines("SELECT [QtyOrdered], [SOHQtyOrdered], [QtyReceived], [SOHQtyReceived] FROM [StockOrderLine]", " "))
+        Assert.Equal({"10 0 B1 " & lBinID}, ReadLines("SELECT [QtyOrdered], [QtyReceived], [SerialBatch], [BinLocationID] FROM [StockOrderBatchDetail] WHERE [StockOrderLineID] = (SELECT [ID] FROM [StockOrderLine])", " "))
+        Assert.Equal({"10"}, ReadLines("SELECT [OnOrderQty] FROM [WMS_ProdWH]", " "))
     End Sub
 
     <Fact>
@@ -287,15 +259,8 @@ Public Class StandInFormsTests
     Public Sub BulkPickSlip_PickedOnAHandheld_ShipsEachOrderItsShare_FromTheBinTheStockWasMovedTo()
         Assert.True(gsecSecurity.Login("admin", "admin", False))
         ' Ten in bin A-01; two orders of the same product, three and five, on one slip being picked.
-        Dim lPrincipalID As Long = Insert("INSERT INTO [WMS_Principal] ([CustomerID]) VALUES (0)", Nothing)
-        Dim lWarehouseID As Long = Insert("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES ('WH1', 'WH1')", Nothing)
-        Dim lBins As Long() = {"A-01", "B-01"}.Select(Function(sBin) Insert("INSERT INTO [WMS_BinLocation] ([Code], [Description], [WarehouseID]) VALUES (@Code, @Code, @WarehouseID)",
-                                                                              New Hashtable From {{"@Code", sBin}, {"@WarehouseID", lWarehouseID}})).ToArray
-        Dim lProductID As Long = Insert("INSERT INTO [Product] ([Code], [ShortDescription], [LongDescription]) VALUES ('BOLT', 'BOLT', 'BOLT')", Nothing)
-        Assert.True(DBStructure.clsProductWarehouse.InsertWMS_ProdWH(gtypConnection, New cls_WMS_ProdWH With {.ProductID = lProductID, .WarehouseID = lWarehouseID, .PrincipalID = lPrincipalID, .Active = YesNoType.Yes}))
-        Assert.True(DBStructure.clsStockAdjustment.SaveStockAdjustment({New cls_WMS_StockTransaction With {
-            .PrincipalID = lPrincipalID, .WarehouseID = lWarehouseID, .ProductID = lProductID, .BinLocationID = lBins(0), .Qty = 10, .TransactionQty = 10,
-            .TransactionType = StockTransType.STOCKADJUST, .TransactionDate = Now, .DocumentDate = Today, .UserID = gchlHandler.UserID, .Reference = "Count"}}, gtypConnection))
+        Dim typStock = AddStockedProduct(0, "BOLT", 10, "A-01", "B-01")
+        Dim lPrincipalID As Long = typStock.PrincipalID, lWarehouseID As Long = typStock.WarehouseID, lBins As Long() = typStock.BinIDs, lProductID As Long = typStock.ProductID
         Dim lPicking As Long = DBStructure.clsParamVar.GetID(gtypConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.Picking)
         Dim lSlipID As Long = Insert("INSERT INTO [CustomerOrderBulkSlip] ([SlipNumber], [StatusID], [AssignedToID], [PrincipalID], [WarehouseID]) VALUES ('S1', @Status, @UserID, @PrincipalID, @WarehouseID)",
                                      New Hashtable From {{"@Status", lPicking}, {"@UserID", gchlHandler.UserID}, {"@PrincipalID", lPrincipalID}, {"@WarehouseID", lWarehouseID}})
@@ -303,13 +268,7 @@ Public Class StandInFormsTests
             Dim typOrder As New cls_CustomerOrder With {.OrderNo = "CO" & dQty, .PrincipalID = lPrincipalID, .WarehouseID = lWarehouseID, .OrderDate = Today, .DeliveryDate = Today,
                 .DateEntered = Now, .LastUpdated = Now, .DeliveryRequired = YesNoType.No, .OperationalStatusID = lPicking}
             typOrder.CustomerOrderLines.Add(New cls_CustomerOrderLine With {.LineNumber = "1", .ProductID = lProductID, .QtyOrdered = dQty, .SOHQuantity = dQty})
-            With gtypConnection.dbcConnector
-                Assert.True(.BeginTransaction())
-                Assert.True(.ExecTransaction(DBStructure.clsCustomerOrder.GetSQL_Insert_CustomerOrder(typOrder, gtypConnection)))
-                typOrder.ID = .Identity
-                Assert.True(DBStructure.clsCustomerOrder.UpdateCustomerOrder(typOrder, False, False, gtypConnection, Nothing, True))
-                Assert.True(.CommitTransaction())
-            End With
+            SaveCustomerOrder(typOrder)
             Insert("UPDATE [CustomerOrder] SET [BulkPickSlipID] = @SlipID WHERE [ID] = @ID", New Hashtable From {{"@SlipID", lSlipID}, {"@ID", typOrder.ID}})
         Next
 
@@ -322,22 +281,18 @@ Public Class StandInFormsTests
         Insert("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [UserID]) VALUES (@Type, @SlipID, @Action, GETDATE(), @UserID)", htValues)
         DBStructure.clsServerQueue.ProcessQueue(gtypConnection, Nothing, True)
 
-        Dim fnRows As Func(Of String, String()) = Function(sSQL) gtypConnection.dbcConnector.GetDataSet(sSQL).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(o) If(TypeOf o Is String, o, CDec(o))))).ToArray
-        Assert.Equal(New String() {}, fnRows("SELECT [LastError] FROM [ServerQueue]"))
-        Assert.Equal({"3 3", "5 5"}, fnRows("SELECT [QtyOrdered], [QtyShipped] FROM [CustomerOrderLine] ORDER BY [ID]"))
-        Assert.Equal({lBins(0) & " 2 0", lBins(1) & " 8 8"}, fnRows("SELECT [BinLocationID], [SOHQty], [ReservedQty] FROM [WMS_ProdWHBatchBin] ORDER BY [BinLocationID]"))
-        Assert.Equal({"8"}, fnRows("SELECT [CommittedQty] FROM [WMS_ProdWHBatch]"))
-        Assert.Equal({DBStructure.clsParamVar.GetID(gtypConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.Picked) & " 1"}, fnRows("SELECT DISTINCT [OperationalStatusID], [WasPicked] FROM [CustomerOrder]"))
+        Assert.Equal(New String() {}, ReadLines("SELECT [LastError] FROM [ServerQueue]", " "))
+        Assert.Equal({"3 3", "5 5"}, ReadLines("SELECT [QtyOrdered], [QtyShipped] FROM [CustomerOrderLine] ORDER BY [ID]", " "))
+        Assert.Equal({lBins(0) & " 2 0", lBins(1) & " 8 8"}, ReadLines("SELECT [BinLocationID], [SOHQty], [ReservedQty] FROM [WMS_ProdWHBatchBin] ORDER BY [BinLocationID]", " "))
+        Assert.Equal({"8"}, ReadLines("SELECT [CommittedQty] FROM [WMS_ProdWHBatch]", " "))
+        Assert.Equal({DBStructure.clsParamVar.GetID(gtypConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.Picked) & " 1"}, ReadLines("SELECT DISTINCT [OperationalStatusID], [WasPicked] FROM [CustomerOrder]", " "))
     End Sub
 
     <Fact>
     Public Sub PurchaseOrderReceivedOnAHandheld_IsMadeWithItsReceivedLine()
         Assert.True(gsecSecurity.Login("admin", "admin", False))
-        Dim lPrincipalID As Long = Insert("INSERT INTO [WMS_Principal] ([CustomerID]) VALUES (0)", Nothing)
-        Dim lWarehouseID As Long = Insert("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES ('WH1', 'WH1')", Nothing)
-        Dim lBinID As Long = Insert("INSERT INTO [WMS_BinLocation] ([Code], [Description], [WarehouseID]) VALUES ('R-01', 'R-01', @WarehouseID)", New Hashtable From {{"@WarehouseID", lWarehouseID}})
-        Dim lProductID As Long = Insert("INSERT INTO [Product] ([Code], [ShortDescription], [LongDescription]) VALUES ('NUT', 'NUT', 'NUT')", Nothing)
-        Assert.True(DBStructure.clsProductWarehouse.InsertWMS_ProdWH(gtypConnection, New cls_WMS_ProdWH With {.ProductID = lProductID, .WarehouseID = lWarehouseID, .PrincipalID = lPrincipalID, .Active = YesNoType.Yes}))
+        Dim typStock = AddStockedProduct(0, "NUT", 0, "R-01")
+        Dim lPrincipalID As Long = typStock.PrincipalID, lWarehouseID As Long = typStock.WarehouseID, lBinID As Long = typStock.BinIDs(0), lProductID As Long = typStock.ProductID
 
         ' Six of a batch received on a handheld into bin R-01, with no order before it (its own number 7001).
         Dim htValues As New Hashtable From {{"@PrincipalID", lPrincipalID}, {"@WarehouseID", lWarehouseID}, {"@ProductID", lProductID}, {"@BinID", lBinID}, {"@UserID", gchlHandler.UserID},
@@ -350,11 +305,10 @@ Public Class StandInFormsTests
         Insert("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [UserID]) VALUES (@Type, 7001, @Action, GETDATE(), @UserID)", htValues)
         DBStructure.clsServerQueue.ProcessQueue(gtypConnection, Nothing, True)
 
-        Dim fnRows As Func(Of String, String()) = Function(sSQL) gtypConnection.dbcConnector.GetDataSet(sSQL).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(o) If(TypeOf o Is String, o, CDec(o))))).ToArray
-        Assert.Equal(New String() {}, fnRows("SELECT [LastError] FROM [ServerQueue]"))
-        Assert.Equal({htValues("@Received") & " Came in DD7"}, fnRows("SELECT [StatusID], [Reference], [DeliveryDocketNo] FROM [PurchaseOrder]"))
-        Assert.Equal({"6 6"}, fnRows("SELECT [QtyOrdered], [QtyReceived] FROM [PurchaseOrderLine]"))
-        Assert.Equal({"6 L1 " & lBinID}, fnRows("SELECT [QtyReceived], [SerialBatch], [BinLocationID] FROM [PurchaseOrderBatchDetail]"))
+        Assert.Equal(New String() {}, ReadLines("SELECT [LastError] FROM [ServerQueue]", " "))
+        Assert.Equal({htValues("@Received") & " Came in DD7"}, ReadLines("SELECT [StatusID], [Reference], [DeliveryDocketNo] FROM [PurchaseOrder]", " "))
+        Assert.Equal({"6 6"}, ReadLines("SELECT [QtyOrdered], [QtyReceived] FROM [PurchaseOrderLine]", " "))
+        Assert.Equal({"6 L1 " & lBinID}, ReadLines("SELECT [QtyReceived], [SerialBatch], [BinLocationID] FROM [PurchaseOrderBatchDetail]", " "))
     End Sub
 
     <Fact>
@@ -377,14 +331,8 @@ Public Class StandInFormsTests
     Public Sub SalesOrderBulkPickSlip_PickedOnAHandheld_ShipsEachOrderItsShare_AndReservesInsteadOfCommitting()
         Assert.True(gsecSecurity.Login("admin", "admin", False))
         ' Ten in bin A-01; two sales orders of the same product, three and five, committed, on one slip whose pick job is out.
-        Dim lPrincipalID As Long = Insert("INSERT INTO [WMS_Principal] ([CustomerID]) VALUES (0)", Nothing)
-        Dim lWarehouseID As Long = Insert("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES ('WH1', 'WH1')", Nothing)
-        Dim lBinID As Long = Insert("INSERT INTO [WMS_BinLocation] ([Code], [Description], [WarehouseID]) VALUES ('A-01', 'A-01', @WarehouseID)", New Hashtable From {{"@WarehouseID", lWarehouseID}})
-        Dim lProductID As Long = Insert("INSERT INTO [Product] ([Code], [ShortDescription], [LongDescription]) VALUES ('BOLT', 'BOLT', 'BOLT')", Nothing)
-        Assert.True(DBStructure.clsProductWarehouse.InsertWMS_ProdWH(gtypConnection, New cls_WMS_ProdWH With {.ProductID = lProductID, .WarehouseID = lWarehouseID, .PrincipalID = lPrincipalID, .Active = YesNoType.Yes}))
-        Assert.True(DBStructure.clsStockAdjustment.SaveStockAdjustment({New cls_WMS_StockTransaction With {
-            .PrincipalID = lPrincipalID, .WarehouseID = lWarehouseID, .ProductID = lProductID, .BinLocationID = lBinID, .Qty = 10, .TransactionQty = 10,
-            .TransactionType = StockTransType.STOCKADJUST, .TransactionDate = Now, .DocumentDate = Today, .UserID = gchlHandler.UserID, .Reference = "Count"}}, gtypConnection))
+        Dim typStock = AddStockedProduct(0, "BOLT", 10, "A-01")
+        Dim lPrincipalID As Long = typStock.PrincipalID, lWarehouseID As Long = typStock.WarehouseID, lBinID As Long = typStock.BinIDs(0), lProductID As Long = typStock.ProductID
         Dim lPickJob As Long = DBStructure.clsParamVar.GetID(gtypConnection, "SALES_ORDER_PHYSICAL_STATUS", eSalesOrdPhysicalStatus.PickJobGenerated)
         Dim lSlipID As Long = Insert("INSERT INTO [SalesOrderBulkSlip] ([SlipNumber], [StatusID], [AssignedToID], [WarehouseID]) VALUES ('S1', @Status, @UserID, @WarehouseID)",
                                      New Hashtable From {{"@Status", lPickJob}, {"@UserID", gchlHandler.UserID}, {"@WarehouseID", lWarehouseID}})
@@ -394,8 +342,7 @@ Public Class StandInFormsTests
                    New Hashtable From {{"@OrderID", lOrderID}, {"@ProductID", lProductID}, {"@WarehouseID", lWarehouseID}, {"@Qty", dQty}})
             Assert.True(DBStructure.clsSalesOrderLine.ReApplyCommittments(lOrderID, lPickJob, gtypConnection))
         Next
-        Dim fnRows As Func(Of String, String()) = Function(sSQL) gtypConnection.dbcConnector.GetDataSet(sSQL).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(o) If(TypeOf o Is String, o, CDec(o))))).ToArray
-        Assert.Equal({"8"}, fnRows("SELECT [CommittedQty] FROM [WMS_ProdWH]"))
+        Assert.Equal({"8"}, ReadLines("SELECT [CommittedQty] FROM [WMS_ProdWH]", " "))
 
         ' The handheld picked all eight from A-01, and the server's queue applies the pick.
         Dim htValues As New Hashtable From {{"@SlipID", lSlipID}, {"@ProductID", lProductID}, {"@BinID", lBinID}, {"@UserID", gchlHandler.UserID},
@@ -406,12 +353,12 @@ Public Class StandInFormsTests
         Insert("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [UserID]) VALUES (@Type, @SlipID, @Action, GETDATE(), @UserID)", htValues)
         DBStructure.clsServerQueue.ProcessQueue(gtypConnection, Nothing, True)
 
-        Assert.Equal(New String() {}, fnRows("SELECT [LastError] FROM [ServerQueue]"))
-        Assert.Equal({"3 3", "5 5"}, fnRows("SELECT [QtyOrdered], [QtyShipped] FROM [SalesOrderLine] ORDER BY [ID]"))
-        Assert.Equal({"10 8"}, fnRows("SELECT [SOHQty], [ReservedQty] FROM [WMS_ProdWHBatchBin]"))
-        Assert.Equal({"0"}, fnRows("SELECT [CommittedQty] FROM [WMS_ProdWH]"))
+        Assert.Equal(New String() {}, ReadLines("SELECT [LastError] FROM [ServerQueue]", " "))
+        Assert.Equal({"3 3", "5 5"}, ReadLines("SELECT [QtyOrdered], [QtyShipped] FROM [SalesOrderLine] ORDER BY [ID]", " "))
+        Assert.Equal({"10 8"}, ReadLines("SELECT [SOHQty], [ReservedQty] FROM [WMS_ProdWHBatchBin]", " "))
+        Assert.Equal({"0"}, ReadLines("SELECT [CommittedQty] FROM [WMS_ProdWH]", " "))
         Dim lPicked As Long = DBStructure.clsParamVar.GetID(gtypConnection, "SALES_ORDER_PHYSICAL_STATUS", eSalesOrdPhysicalStatus.Picked)
-        Assert.Equal({CStr(lPicked)}, fnRows("SELECT [OperationalStatusID] FROM [SalesOrder] UNION SELECT [StatusID] FROM [SalesOrderBulkSlip]"))
+        Assert.Equal({CStr(lPicked)}, ReadLines("SELECT [OperationalStatusID] FROM [SalesOrder] UNION SELECT [StatusID] FROM [SalesOrderBulkSlip]", " "))
     End Sub
 
     <Fact>
@@ -455,28 +402,17 @@ Public Class StandInFormsTests
     Public Sub LabelsVerifiedForAManifest_DespatchItsPickedOrder_WhenTheClientSaysSo()
         Assert.True(gsecSecurity.Login("admin", "admin", False))
         ' Ten in bin A-01; an order of four picked from them, on a consignment on a manifest.
-        Dim lPrincipalID As Long = Insert("INSERT INTO [WMS_Principal] ([CustomerID]) VALUES (0)", Nothing)
-        Dim lWarehouseID As Long = Insert("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES ('WH1', 'WH1')", Nothing)
-        Dim lBinID As Long = Insert("INSERT INTO [WMS_BinLocation] ([Code], [Description], [WarehouseID]) VALUES ('A-01', 'A-01', @WarehouseID)", New Hashtable From {{"@WarehouseID", lWarehouseID}})
-        Dim lProductID As Long = Insert("INSERT INTO [Product] ([Code], [ShortDescription], [LongDescription]) VALUES ('BOLT', 'BOLT', 'BOLT')", Nothing)
-        Assert.True(DBStructure.clsProductWarehouse.InsertWMS_ProdWH(gtypConnection, New cls_WMS_ProdWH With {.ProductID = lProductID, .WarehouseID = lWarehouseID, .PrincipalID = lPrincipalID, .Active = YesNoType.Yes}))
-        Assert.True(DBStructure.clsStockAdjustment.SaveStockAdjustment({New cls_WMS_StockTransaction With {
-            .PrincipalID = lPrincipalID, .WarehouseID = lWarehouseID, .ProductID = lProductID, .BinLocationID = lBinID, .Qty = 10, .TransactionQty = 10,
-            .TransactionType = StockTransType.STOCKADJUST, .TransactionDate = Now, .DocumentDate = Today, .UserID = gchlHandler.UserID, .Reference = "Count"}}, gtypConnection))
+        Dim typStock = AddStockedProduct(0, "BOLT", 10, "A-01")
+        Dim lPrincipalID As Long = typStock.PrincipalID, lWarehouseID As Long = typStock.WarehouseID, lBinID As Long = typStock.BinIDs(0), lProductID As Long = typStock.ProductID
         Dim typOrder As New cls_CustomerOrder With {.OrderNo = "CO1", .PrincipalID = lPrincipalID, .WarehouseID = lWarehouseID, .OrderDate = Today, .DeliveryDate = Today,
             .DateEntered = Now, .LastUpdated = Now, .WasPicked = YesNoType.Yes, .DeliveryRequired = YesNoType.No,
             .OperationalStatusID = DBStructure.clsCustomerOrderPhysicalStatusVariables.GetStatusID(eCustOrdPhysicalStatus.Picked, gtypConnection)}
         typOrder.CustomerOrderLines.Add(New cls_CustomerOrderLine With {.LineNumber = "1", .ProductID = lProductID, .QtyOrdered = 4, .SOHQuantity = 4, .QtyShipped = 4})
-        With gtypConnection.dbcConnector
-            Assert.True(.BeginTransaction())
-            Assert.True(.ExecTransaction(DBStructure.clsCustomerOrder.GetSQL_Insert_CustomerOrder(typOrder, gtypConnection)))
-            typOrder.ID = .Identity
-            Assert.True(DBStructure.clsCustomerOrder.UpdateCustomerOrder(typOrder, False, False, gtypConnection, Nothing, True))
-            Assert.True(DBStructure.clsCustomerOrderBatchDetail.SaveCustomerOrderBatchDetais(New List(Of cls_CustomerOrderBatchDetail) From {New cls_CustomerOrderBatchDetail With {
-                .CustomerOrderID = typOrder.ID, .CustomerOrderLineID = typOrder.CustomerOrderLines(0).ID, .ProductID = lProductID, .QtyShipped = 4, .SOHQtyShipped = 4, .PickedFlag = YesNoType.Yes,
-                .ProdWHBatchBinID = CLng(gtypConnection.dbcConnector.GetDataSet("SELECT [ID] FROM [WMS_ProdWHBatchBin]").Tables(0).Rows(0)(0))}}, gtypConnection))
-            Assert.True(.CommitTransaction())
-        End With
+        SaveCustomerOrder(typOrder, Sub()
+                                        Assert.True(DBStructure.clsCustomerOrderBatchDetail.SaveCustomerOrderBatchDetais(New List(Of cls_CustomerOrderBatchDetail) From {New cls_CustomerOrderBatchDetail With {
+                                            .CustomerOrderID = typOrder.ID, .CustomerOrderLineID = typOrder.CustomerOrderLines(0).ID, .ProductID = lProductID, .QtyShipped = 4, .SOHQtyShipped = 4, .PickedFlag = YesNoType.Yes,
+                                            .ProdWHBatchBinID = CLng(gtypConnection.dbcConnector.GetDataSet("SELECT [ID] FROM [WMS_ProdWHBatchBin]").Tables(0).Rows(0)(0))}}, gtypConnection))
+                                    End Sub)
         Dim htValues As New Hashtable From {{"@OrderID", typOrder.ID}, {"@LineID", typOrder.CustomerOrderLines(0).ID}, {"@UserID", gchlHandler.UserID},
                                             {"@Yes", DBStructure.clsParamVar.GetID(gtypConnection, "YESNO", YesNoType.Yes)}, {"@Type", CInt(eServerQueueReferenceType.LabelVerification)}}
         htValues("@ConsignmentID") = Insert("INSERT INTO [TMS_Consignment] ([CustomerOrderID]) VALUES (@OrderID)", htValues)
@@ -492,12 +428,11 @@ Public Class StandInFormsTests
         Insert("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [UserID]) VALUES (@Type, @VerificationID, 0, GETDATE(), @UserID)", htValues)
         DBStructure.clsServerQueue.ProcessQueue(gtypConnection, Nothing, True)
 
-        Dim fnRows As Func(Of String, String()) = Function(sSQL) gtypConnection.dbcConnector.GetDataSet(sSQL).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(o) If(TypeOf o Is String, o, CDec(o))))).ToArray
-        Assert.Equal(New String() {}, fnRows("SELECT [LastError] FROM [ServerQueue]"))
-        Assert.Equal({"6"}, fnRows("SELECT [SOHQty] FROM [WMS_ProdWHBatchBin] UNION SELECT [SOHQty] FROM [WMS_ProdWHBatch] UNION SELECT [SOHQty] FROM [WMS_ProdWH]"))
-        Assert.Equal({"-4"}, fnRows("SELECT [Qty] FROM [WMS_StockTransaction] WHERE [TransactionType] = " & CInt(StockTransType.STOCKDESPATCH)))
+        Assert.Equal(New String() {}, ReadLines("SELECT [LastError] FROM [ServerQueue]", " "))
+        Assert.Equal({"6"}, ReadLines("SELECT [SOHQty] FROM [WMS_ProdWHBatchBin] UNION SELECT [SOHQty] FROM [WMS_ProdWHBatch] UNION SELECT [SOHQty] FROM [WMS_ProdWH]", " "))
+        Assert.Equal({"-4"}, ReadLines("SELECT [Qty] FROM [WMS_StockTransaction] WHERE [TransactionType] = @Type", " ", New Hashtable From {{"@Type", CInt(StockTransType.STOCKDESPATCH)}}))
         Assert.Equal({DBStructure.clsCustomerOrderPhysicalStatusVariables.GetStatusID(eCustOrdPhysicalStatus.Despatched, gtypConnection) & " 1"},
-                     fnRows("SELECT [CustomerOrder].[OperationalStatusID], [TMS_Manifest].[LabelsVerifiedFlag] FROM [CustomerOrder], [TMS_Manifest]"))
+                     ReadLines("SELECT [CustomerOrder].[OperationalStatusID], [TMS_Manifest].[LabelsVerifiedFlag] FROM [CustomerOrder], [TMS_Manifest]", " "))
     End Sub
 
     <Fact>
