@@ -123,7 +123,7 @@ Partial Public Class clsInvoice
                     Case eInvoiceRunType.WMS
                         ' Defaults are read only on the first WMS invoice of a call. The fuel levy
                         ' settings go into shared fields and persist into later calls. bFuelLevy
-                        ' stays False unless CALCULATE_FUEL_LEVY equals the Yes code.
+                        ' stays False unless CALCULATE_FUEL_LEVY equals the Yes row's ID.
                         If oDefaultValues Is Nothing Then
                             oDefaultValues = New clsDefaultValueVar(typConnection, "SERVICE_CHARGES")
 

@@ -802,9 +802,9 @@ Public Class clsPrintPurchaseRequest : Implements IDisposable
                     stbLines.Replace("%LineNotes%", System.Web.HttpUtility.HtmlEncode(.Item("Notes").ToString))
 
                     lTaxID = CLng(.Item("TaxID"))
-                    ' TextField1 of the TAX parameter holds a percentage. Example: "10" gives
+                    ' NumField1 of the TAX parameter holds a percentage. Example: 10 gives
                     ' 0.1, so a unit cost of 25.00 gives tax 2.50 and 27.50 including tax.
-                    ' Non-numeric text gives 0.
+                    ' A tax that is not found gives 0.
                     decTaxRate = Val(clsParamVar.GetValue(typConnection, "TAX", ReturnTypes.ID, lTaxID, ReturnTypes.NumField1, False, False).ToString) / 100
 
                     'GenLedger - Tax - Get Line Tax from Tax table
