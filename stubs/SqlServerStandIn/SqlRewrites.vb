@@ -295,7 +295,7 @@ Friend Module SqlRewrites
     Friend Function ParseCreateRoutine(ByVal mskSQL As MaskedSql, ByRef sName As String) As Routine
         Dim mtcCreate As Match = Regex.Match(mskSQL.Text, "^\s*CREATE\s+(FUNCTION|PROC(?:EDURE)?)\s+(?:dbo\s*\.\s*)?(\x02\d+\x02|\w+)", RX_OPT)
         If Not mtcCreate.Success Then Return Nothing
-        sName = Unmask(mtcCreate.Groups(2).Value, mskSQL).Trim("["c, "]"c, """"c)
+        sName = PlainName(mtcCreate.Groups(2).Value, mskSQL)
         Dim sRest As String = mskSQL.Text.Substring(mtcCreate.Length)
         Dim rtnReturn As New Routine With {.Kind = RoutineKind.Procedure}
         Dim mtcBody As Match

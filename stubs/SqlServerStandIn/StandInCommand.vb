@@ -446,10 +446,8 @@ Public Class StandInCommand
             Dim sName As String = SqlRewrites.PlainName(mtcIsNull.Groups(2).Value, mskSQL)
             If Not dtResult.Columns.Contains(sName) OrElse dtResult.Columns(sName).DataType Is GetType(Boolean) Then Continue For
             ' A bit column of that name in a table the statement names.
-            Using cmdBit As New SqliteCommand("SELECT COUNT(*) FROM sqlite_master AS [M] JOIN pragma_table_info([M].[name]) AS [C] WHERE [M].[type] = 'table' " &
-                                              "AND [C].[name] = @Column COLLATE NOCASE AND [C].[type] = 'bit' COLLATE NOCASE AND instr(lower(@Statement), lower([M].[name])) > 0", _conConnection.InnerConnection)
-                Dim trnCurrent As StandInTransaction = If(_trnTransaction, _conConnection.CurrentTransaction)
-                If trnCurrent IsNot Nothing AndAlso trnCurrent.InnerTransaction IsNot Nothing Then cmdBit.Transaction = trnCurrent.InnerTransaction
+            Using cmdBit As SqliteCommand = InnerCommand("SELECT COUNT(*) FROM sqlite_master AS [M] JOIN pragma_table_info([M].[name]) AS [C] WHERE [M].[type] = 'table' " &
+                                                         "AND [C].[name] = @Column COLLATE NOCASE AND [C].[type] = 'bit' COLLATE NOCASE AND instr(lower(@Statement), lower([M].[name])) > 0")
                 cmdBit.Parameters.Add(New SqliteParameter("@Column", SqlRewrites.PlainName(mtcIsNull.Groups(1).Value, mskSQL)))
                 cmdBit.Parameters.Add(New SqliteParameter("@Statement", SqlRewrites.Unmask(sUnit, mskSQL)))
                 If Convert.ToInt64(cmdBit.ExecuteScalar()) = 0 Then Continue For
