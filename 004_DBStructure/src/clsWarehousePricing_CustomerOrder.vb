@@ -48,7 +48,7 @@ Public Class clsWarehousePricing_CustomerOrder
             End If
             If typCustomerOrder Is Nothing Then Exit Function
 
-            If Val(_typPricingDefaults.GetValue("DISABLE_DOCUMENT_PRICING", EnumReturnValue.eValue)) = Val(clsYesNoVar.GetValue(_typConnection, YesNoType.eYes, ReturnTypes.Code)) Then
+            If Val(_typPricingDefaults.GetValue("DISABLE_DOCUMENT_PRICING", EnumReturnValue.eValue)) = Val(clsYesNoVar.GetValue(_typConnection, YesNoType.eYes, ReturnTypes.ID)) Then
                 Calculate = True
                 Exit Function
             End If
