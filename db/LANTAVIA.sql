@@ -6254,7 +6254,7 @@ CREATE TABLE [PurchaseOrderLine] (
     [ProductDesc] nvarchar(255) NOT NULL DEFAULT '',
     [WarehouseStockOnHand] decimal(18,6) NOT NULL DEFAULT 0,
     [Batched] int NOT NULL DEFAULT 0,
-    [GUID] nvarchar(50) NOT NULL DEFAULT '',
+    [GUID] uniqueidentifier NOT NULL DEFAULT (NEWID()),
     [StockOrderID] bigint NOT NULL DEFAULT 0
 )
 GO
