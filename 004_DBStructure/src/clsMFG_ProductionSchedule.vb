@@ -817,7 +817,8 @@ Public Class clsMFG_ProductionSchedule
     ''' </summary>
     Public Shared Function GetSchedule_OffLineDate(ByRef typSchedule As cls_MFG_ProductionSchedule, typDay_List() As cls_MFG_ProductionLineDay, iDayRow As Integer, iOnLineSequence As Integer, typConnection As IConnectionVars) As Boolean
         Try
-            Dim typCalendarDay As New cls_MFG_ProductionLineDay
+            ' A unit whose stages end on its on-line day goes off line that day.
+            Dim typCalendarDay As cls_MFG_ProductionLineDay = typDay_List(iDayRow)
             Dim iRemainingStagesToSchedule As Integer
             With typDay_List(iDayRow)
                 ' Counts the stages still to run after the on-line day. The unit needs

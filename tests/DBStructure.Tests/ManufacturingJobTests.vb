@@ -203,6 +203,16 @@ Public Class ManufacturingJobTests
     End Sub
 
     <Fact>
+    Public Sub ProductionSchedule_AUnitWhoseStagesEndOnItsOnLineDay_GoesOffLineThatDay()
+        Dim lIDs() As Long = AddProductionLine(New Date(2026, 3, 2), 5)
+        ' Three a day: the two units after a day's first cover the line's two stages.
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("UPDATE [MFG_ProductionLineDay] SET [DefaultDailyQty] = 3 WHERE [DefaultDailyQty] = 2"))
+        Assert.True(New DBStructure.clsMFG_ProductionSchedule().Generate_ProductionSchedule(gtypConnection, lIDs(0), New Date(2026, 3, 2)))
+        Dim dtsDays As DataSet = gtypConnection.dbcConnector.GetDataSet("SELECT [OnLineDate], [OnLineSequence], [OffLineDate] FROM [MFG_ProductionSchedule] ORDER BY [ID]")
+        Assert.Equal({"2/3 1 2/3", "2/3 2 3/3", "2/3 3 3/3", "3/3 1 3/3"}, dtsDays.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Format("{0:d/M} {1} {2:d/M}", r(0), r(1), r(2))))
+    End Sub
+
+    <Fact>
     Public Sub ProductionSchedule_RunAgainFromTheSameStart_BooksOnlyTheDaysCapacityLeft()
         Dim lIDs() As Long = AddProductionLine(New Date(2026, 3, 2), 10)
         gchlHandler.GetMessageHistory()
