@@ -814,12 +814,15 @@ Public Class clsBOM
 				End If
 			Next
 			' Added rows take their SortingPosition as their ID, so they no longer match
-			' MFG_BOMProcess IDs. SaveBOMData never writes them.
+			' MFG_BOMProcess IDs. SaveBOMData never writes them. This BOM's own rows point at
+			' their parent's SortingPosition too; deeper rows were renumbered by their own call.
 			If bIsAddedBOM = True Then
 				' Break sort links
 				For iLoop = 0 To typProcesses.Length - 1
 					typProcess = typProcesses(iLoop)
 					typProcess.ID = typProcess.SortingPosition
+					Dim drwParents() As DataRow = dtsBOM.Tables(0).Select("[ID] = " & typProcess.ParentID)
+					If typProcess.BOMID = lBOMID AndAlso drwParents.Length > 0 Then typProcess.ParentID = CLng(drwParents(0)("SortingPosition"))
 				Next
 			End If
 		Catch err As Exception

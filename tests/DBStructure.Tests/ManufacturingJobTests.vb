@@ -242,6 +242,8 @@ Public Class ManufacturingJobTests
             Dim lFrame As Long = AddProduct("FRAME", True)
             Dim lLeg As Long = AddProduct("LEG", False)
             Dim lSeat As Long = AddProduct("SEAT", False)
+            ' The seat's BOM is saved first, so the frame's rows are not numbered as their positions.
+            Assert.True(DBStructure.clsBOM.InsertMFG_BOM(New cls_MFG_BOM With {.Name = "SEAT", .ProductID = lSeat, .Processes = {NewProcess(1, 0, lSeat, 1)}}, gtypConnection))
             Dim typFrame As New cls_MFG_BOM With {.Name = "FRAME", .ProductID = lFrame, .DefaultEntry = 1, .Processes = {NewProcess(1, 0, lFrame, 1), NewProcess(2, 1, lLeg, 4)}}
             Assert.True(DBStructure.clsBOM.InsertMFG_BOM(typFrame, gtypConnection))
             Dim typChair As New cls_MFG_BOM With {.Name = "CHAIR", .ProductID = lChair, .DefaultEntry = 1, .Processes = {NewProcess(1, 0, lChair, 1), NewProcess(2, 1, lFrame, 2, typFrame.ID), NewProcess(3, 1, lSeat, 1)}}
@@ -261,6 +263,7 @@ Public Class ManufacturingJobTests
             Dim typRead As cls_MFG_Job = objJobs.GetMFG_Job(typJob.ID)
             Assert.Equal({"J0001", typJob.ID.ToString, typJob.ID.ToString}, {typRead.JobNumber, typRead.ParentJobID.ToString, typRead.TopMostJobID.ToString})
             Assert.Equal({lChair, lFrame, lLeg, lSeat}, typRead.Processes.Select(Function(p) p.ProductID))
+            Assert.Equal({0L, typRead.Processes(0).ID, typRead.Processes(1).ID, typRead.Processes(0).ID}, typRead.Processes.Select(Function(p) p.ParentID))
             ' The operations hang on the job's own copies of the parts.
             Dim dtvOperations As DataView = New DBStructure.clsMFGJobOperation(gtypConnection).GetMFGJobOperationLines(typJob.ID)
             Assert.Equal({"10 Fit seat ASSY " & typRead.Processes(3).ID, "20 Check ASSY " & typRead.Processes(0).ID},
