@@ -25,7 +25,13 @@ Public Class clsBankReconciliation
             With typConnection.dbcConnector
                 bResult = .BeginTransaction()
                 If typBankReconciliation.ID = 0 Then
-                    If bResult Then bResult = .ExecTransaction(clsFMS_BankReconciliation.GetSQL_Insert_FMS_BankReconciliation(typBankReconciliation, typConnection))
+                    Dim sSQL As String = clsFMS_BankReconciliation.GetSQL_Insert_FMS_BankReconciliation(typBankReconciliation, typConnection)
+                    ' No statement: the builder has already said why (an empty statement number).
+                    If bResult And sSQL = "" Then
+                        .RollbackTransaction()
+                        Return False
+                    End If
+                    If bResult Then bResult = .ExecTransaction(sSQL)
                     If bResult Then typBankReconciliation.ID = .Identity()
                 Else
                     If bResult Then bResult = .ExecTransaction(clsFMS_BankReconciliation.GetSQL_Update_FMS_BankReconciliation(typBankReconciliation, typConnection) & vbNewLine &

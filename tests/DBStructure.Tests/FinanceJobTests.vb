@@ -251,9 +251,9 @@ Public Class FinanceJobTests
         Assert.Equal({"1|2"}, ReadLines("SELECT [BankReconciliationID], [ReferenceID] FROM [FMS_BankReconciliation_Detail] ORDER BY [ID]"))
         Assert.Equal("BR00000001|1055", ReadLines("SELECT [ReconciliationNo], [ClosingBalance] FROM [FMS_BankReconciliation]").Single())
 
-        ' One without its statement number is refused, its lines with it.
+        ' One without its statement number is refused with that one message, its lines with it.
         Assert.False(DBStructure.clsBankReconciliation.SaveBankReconciliation(New cls_FMS_BankReconciliation With {.StatementDate = #12/31/2026#, .BankAccountID = 1}, {typLines(0)}, gtypConnection))
-        Assert.Contains("[StatementNo] cannot be empty.", gchlHandler.GetMessageHistory())
+        Assert.Equal("GetSQL_Insert_FMS_BankReconciliation: [StatementNo] cannot be empty.", gchlHandler.GetMessageHistory().Trim)
         Assert.Equal({"1|2"}, ReadLines("SELECT [BankReconciliationID], [ReferenceID] FROM [FMS_BankReconciliation_Detail] ORDER BY [ID]"))
     End Sub
 
