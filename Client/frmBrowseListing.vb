@@ -16,7 +16,7 @@ Public Class frmBrowseListing
     Public Property Code As String = ""
 
     Private ReadOnly _sMenuName As String
-    Private ReadOnly grdListing As New LANTAVIAGrid.XtraDBGrid With {.Dock = DockStyle.Fill, .Name = "grdListing"}
+    Public ReadOnly Property dgListing As New LANTAVIAGrid.XtraDBGrid With {.Dock = DockStyle.Fill, .Name = "grdListing"}
 
     ''' <summary>
     ''' The query of each browse name: ID, Code and Description of its table. @SearchField1 is the
@@ -51,17 +51,17 @@ Public Class frmBrowseListing
         Dim btnCancel As New Button With {.Text = "Cancel", .DialogResult = DialogResult.Cancel}
         Dim pnlButtons As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .Height = 34, .FlowDirection = FlowDirection.RightToLeft}
         pnlButtons.Controls.AddRange(New Control() {btnCancel, btnOK})
-        grdListing.MainView = New LANTAVIAGrid.XtraDBGridView
-        grdListing.ReadOnly = True
-        grdListing.SelectFullRow = True
-        grdListing.GridColumnInfo = {GridColumn("ID", "ID", 0), GridColumn("Code", "Code", 120), GridColumn("Description", "Description", 260)}
-        Controls.Add(grdListing)
+        dgListing.MainView = New LANTAVIAGrid.XtraDBGridView
+        dgListing.ReadOnly = True
+        dgListing.SelectFullRow = True
+        dgListing.GridColumnInfo = {GridColumn("ID", "ID", 0), GridColumn("Code", "Code", 120), GridColumn("Description", "Description", 260)}
+        Controls.Add(dgListing)
         Controls.Add(pnlButtons)
         AcceptButton = btnOK
         CancelButton = btnCancel
         AddHandler btnOK.Click, Sub() ChooseRow()
-        AddHandler grdListing.DoubleClick, Sub() ChooseRow()
-        AddHandler grdListing.ProcessGridKey, Sub(sender As Object, e As KeyEventArgs)
+        AddHandler dgListing.DoubleClick, Sub() ChooseRow()
+        AddHandler dgListing.ProcessGridKey, Sub(sender As Object, e As KeyEventArgs)
                                                   If e.KeyData <> Keys.Enter Then Exit Sub
                                                   ChooseRow()
                                                   e.Handled = True
@@ -72,8 +72,12 @@ Public Class frmBrowseListing
         Return New LANTAVIA.Entities.TB_GridColumnInfoType With {.DBFieldName = sField, .HeaderText = sHeader, .ColWidth = iWidth, .Visible = iWidth > 0, .ReadonlyFlag = YesNoType.Yes}
     End Function
 
-    ''' <summary>Reads the rows once the lookup has handed its conditions over.</summary>
     Private Sub frmBrowseListing_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
+        Initialise()
+    End Sub
+
+    ''' <summary>Reads the rows once the lookup has handed its conditions over (also for a lookup that finds a typed code in them).</summary>
+    Public Sub Initialise()
         Try
             Dim oProductID As Object = Nothing
             SearchConditions.TryGetValue("ProductID", oProductID)
@@ -83,7 +87,7 @@ Public Class frmBrowseListing
                 gchlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, gtypConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
                 Exit Sub
             End If
-            grdListing.DataSource = dtsRows.Tables(0)
+            dgListing.DataSource = dtsRows.Tables(0)
         Catch ex As Exception
             gchlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try
@@ -91,9 +95,9 @@ Public Class frmBrowseListing
 
     ''' <summary>Hands the focused row back to the lookup and closes with OK; nothing when no row is focused.</summary>
     Private Sub ChooseRow()
-        If grdListing.CurrentRowIndex < 0 Then Exit Sub
-        ID = CLng(grdListing.Item(grdListing.CurrentRowIndex, grdListing.ColIndex("ID")))
-        Code = grdListing.Item(grdListing.CurrentRowIndex, grdListing.ColIndex("Code")).ToString
+        If dgListing.CurrentRowIndex < 0 Then Exit Sub
+        ID = CLng(dgListing.Item(dgListing.CurrentRowIndex, dgListing.ColIndex("ID")))
+        Code = dgListing.Item(dgListing.CurrentRowIndex, dgListing.ColIndex("Code")).ToString
         DialogResult = DialogResult.OK
     End Sub
 

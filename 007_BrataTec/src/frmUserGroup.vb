@@ -679,9 +679,11 @@ Public Class frmUserGroup
             With tlMembers
                 .Nodes.Clear()
             End With
+            _lstMembers.Clear()
             With tlFunctionGroup
                 .Nodes.Clear()
             End With
+            _lstFGs.Clear()
             ' After a full clear the ID is 0, so browsing is offered except in Entry mode.
             If _typUserGroup.ID > 0 Then
                 DisableBrowsing()

@@ -1,8 +1,8 @@
 ''' <summary>
 ''' The lookup behind the advanced text boxes (AdvancedTextBox here and
 ''' LANTAVIA_DX_Controls.LANTAVIA_DX_Textbox_Advanced): finds one record by ID, code or
-''' description through the box's iGetDetails object, or through the [Param] rows of ParamName,
-''' and lets the user browse for one in the listing form named by MenuName.
+''' description through the box's iGetDetails object, the [Param] rows of ParamName or else the
+''' rows of the listing form named by MenuName, and lets the user browse for one in that listing.
 ''' </summary>
 Public Class clsAdvancedTextBox
 
@@ -57,11 +57,52 @@ Public Class clsAdvancedTextBox
                     End With
                     Return True
                 End If
+                Return False
+            End If
+
+            If MenuName <> "" Then
+                ' The rows of the listing that the browse opens: ID first, Code second
+                Dim frmListing As Object = GetListing()
+                If frmListing Is Nothing OrElse frmListing.GetType.GetProperty("dgListing") Is Nothing Then Return False
+                Using CType(frmListing, Form)
+                    frmListing.Initialise()
+                    Dim dtvRows As DataView = TryCast(frmListing.dgListing.DataSource, DataView)
+                    If dtvRows Is Nothing OrElse dtvRows.Table.Columns.Count < 2 Then Return False
+                    Dim iDescription As Integer = dtvRows.Table.Columns.IndexOf("Description")
+                    Dim iColumn As Integer = If(eSearch = eSearchField.ID, 0, If(eSearch = eSearchField.Description, iDescription, 1))
+                    Dim sValue As String = If(eSearch = eSearchField.ID, lID.ToString, If(eSearch = eSearchField.Description, sDescription, sCode))
+                    If iColumn < 0 Then Return False
+                    Dim drvFound As DataRowView = Nothing
+                    For Each drvRow As DataRowView In dtvRows
+                        If Not String.Equals(drvRow(iColumn).ToString, If(sValue, ""), StringComparison.OrdinalIgnoreCase) Then Continue For
+                        If drvFound IsNot Nothing Then Return False
+                        drvFound = drvRow
+                    Next
+                    If drvFound Is Nothing Then Return False
+                    ' As the browse: the listing hands back the ID and the code
+                    SetResult(CLng(Val(drvFound(0).ToString)), drvFound(1).ToString, "", NumericValue)
+                    Return True
+                End Using
             End If
         Catch ex As Exception
             ReportError(ex)
         End Try
         Return False
+    End Function
+
+    ''' <summary>The listing form of MenuName, holding the lookup's conditions for its query; Nothing when there is none.</summary>
+    Private Function GetListing() As Object
+        If CentralHandler Is Nothing Then Return Nothing
+        Dim oHandler As Object = CentralHandler
+        Dim frmListing As Object = oHandler.ApplicationObject.GetForm(MenuName)
+        If frmListing Is Nothing Then Return Nothing
+        ' A listing takes the lookup's conditions for its query
+        If frmListing.GetType.GetProperty("SearchConditions") IsNot Nothing Then
+            frmListing.SearchConditions = New Dictionary(Of String, Object)(SearchConditions, StringComparer.OrdinalIgnoreCase)
+            frmListing.SearchField1Value = SearchField1Value
+            frmListing.SearchField2Value = SearchField2Value
+        End If
+        Return frmListing
     End Function
 
     ''' <summary>
@@ -71,16 +112,8 @@ Public Class clsAdvancedTextBox
     Public Function Browse(ByVal ctlOwner As Control, ByVal sFilter As String) As Boolean
         Try
             If MenuName <> "" Then
-                If CentralHandler Is Nothing Then Return False
-                Dim oHandler As Object = CentralHandler
-                Dim frmListing As Object = oHandler.ApplicationObject.GetForm(MenuName)
+                Dim frmListing As Object = GetListing()
                 If frmListing Is Nothing Then Return False
-                ' A listing takes the lookup's conditions for its query
-                If frmListing.GetType.GetProperty("SearchConditions") IsNot Nothing Then
-                    frmListing.SearchConditions = New Dictionary(Of String, Object)(SearchConditions, StringComparer.OrdinalIgnoreCase)
-                    frmListing.SearchField1Value = SearchField1Value
-                    frmListing.SearchField2Value = SearchField2Value
-                End If
                 Dim dlgResult As DialogResult
                 If ctlOwner IsNot Nothing AndAlso ctlOwner.FindForm IsNot Nothing Then
                     dlgResult = CType(frmListing, Form).ShowDialog(ctlOwner.FindForm)

@@ -231,6 +231,23 @@ Public Class SecurityJobTests
     End Sub
 
     <Fact>
+    Public Sub UserGroup_PickedAgainAfterAClear_ClosesWithoutAskingWhenUnchanged()
+        With gtypConnection.dbcConnector
+            Assert.True(.ExecSQL("INSERT INTO [UserGroup] ([Code], [Description], [Notes], [CreatedDateTime], [LastUpdatedDateTime]) VALUES ('UG_CLERKS', 'Clerks', '', GETDATE(), GETDATE())"))
+            Assert.True(.ExecSQL("INSERT INTO [FunctionGroup] ([Code], [Description]) VALUES ('FG_STOCK', 'Stock')"))
+            Assert.True(.ExecSQL("INSERT INTO [UserGroup_FunctionGroup] ([UserGroupID], [FunctionGroupID]) SELECT G.[ID], F.[ID] FROM [UserGroup] AS G, [FunctionGroup] AS F"))
+            Assert.True(.ExecSQL("INSERT INTO [User_UserGroup] ([UserID], [UserGroupID]) SELECT U.[ID], G.[ID] FROM [User] AS U, [UserGroup] AS G WHERE U.[Username] = 'admin'"))
+        End With
+        Dim frmGroup As Form = EditFromListing(Of BrataTec.frmUserGroup)("mnuusergroup_listing", "UG_CLERKS")
+        Ctl(frmGroup, "btnClear").PerformClick()
+        AddFromPickList(Of BrataTec.frmUserGroup_ListBox)(frmGroup, "btnBrowseUserGroup", "UG_CLERKS")
+        Assert.Equal({"FG_STOCK"}, TreeShown(Ctl(frmGroup, "tlFunctionGroup")))
+        Ctl(frmGroup, "btnExit").PerformClick()
+        Assert.Equal("", gchlHandler.GetMessageHistory())
+        Assert.True(frmGroup.IsDisposed)
+    End Sub
+
+    <Fact>
     Public Sub FunctionGroup_FunctionsAndUserGroups_ShownWhenReopenedAndAfterAnEdit()
         With gtypConnection.dbcConnector
             Assert.True(.ExecSQL("INSERT INTO [Function] ([Code], [Description], [Type], [SortingPosition]) VALUES ('mnuStockCount', 'Stock Count', 2, 1), ('mnuBins', 'Bins', 2, 2), ('mnuLabels', 'Labels', 2, 3)"))

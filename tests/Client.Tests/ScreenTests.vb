@@ -181,6 +181,21 @@ Public Class ScreenTests
     End Sub
 
     <Fact>
+    Public Sub Pricing_ASupplierInitiatedPriceShowsItsSupplierAgain()
+        Dim typCode = AddCustomerRateCode()
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [Debtor] ([DebtorNo], [DebtorName]) VALUES ('CUST1', 'First customer')"))
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [Creditor] ([Code], [Name]) VALUES ('S400', 'Other supplier'), ('S500', 'Supplier')"))
+        Dim htbKeys As New Hashtable From {{"@Code", typCode.CodeID}, {"@Table", typCode.TableID}, {"@Type", CInt(enumPricingType.TMS_Pricing)}, {"@Date", Today}}
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [PricingHeader] ([PricingCodeID], [PricingTableTypeID_1], [PricingTableID_1], [PricingTypeID], [LastUpdated]) SELECT @Code, @Table, [ID], @Type, GETDATE() FROM [Debtor]", htbKeys))
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [PricingEffectiveDate] ([PricingHeaderID], [EffectiveDate], [FixedValue], [SupplierID], [ClaimAmount]) SELECT [PricingHeader].[ID], @Date, 12.5, [Creditor].[ID], 1.75 FROM [PricingHeader], [Creditor] WHERE [Creditor].[Code] = 'S500'", htbKeys))
+        Dim frmPricing As DBStructure.frmPricing = Open(Of DBStructure.frmPricing)("mnupricing_entry")
+        Ctl(Of LANTAVIA_DX_Controls.LANTAVIA_DX_Textbox_Advanced)(frmPricing, "txtPricingCode").PopulateDetails(typCode.CodeID)
+        Ctl(Of LANTAVIA_DX_Controls.LANTAVIA_DX_Textbox_Advanced)(frmPricing, "txtPricingTable_1").PopulateDetails(CLng(gtypConnection.dbcConnector.GetDataSet("SELECT [ID] FROM [Debtor]").Tables(0).Rows(0)(0)))
+        Assert.Equal("", gchlHandler.GetMessageHistory())
+        Assert.Equal("S500", Ctl(Of Control)(frmPricing, "txtSupplier").Text)
+    End Sub
+
+    <Fact>
     Public Sub PricingListing_ShowsItsAmountsInTheLanguagesFormat()
         Dim typCode = AddCustomerRateCode()
         Dim lTableID As Long = typCode.TableID, lCodeID As Long = typCode.CodeID
