@@ -12968,7 +12968,7 @@ GO
 -- The e-mail and SMS logs' lists (clsParamVar finds each by its enum value in NumField1): the run
 -- types EMAILLOG_RUN_TYPE (EnumEmailLogRunType) and EMAILLOGDETAIL_RUN_TYPE
 -- (EnumEmailLogDetailRunType), the line statuses EMAILLOGDETAIL_STATUS (EnumEmailLogDetailStatus,
--- also in TextField1, where the SMS sender looks them up) and the log statuses EMAILLOG_STATUS
+-- also in TextField1) and the log statuses EMAILLOG_STATUS
 -- (EnumEmailLogStatus; TextField1 the line status an SMS log of that status answers to, NumField1
 -- 25 the unread log that clsSMSLog creates); the manifest lines' SMS statuses
 -- (EnumManifestSmsStatus) and the e-mail log's number series.

@@ -72,7 +72,7 @@ Public Class clsSendSMS
             ' Only logs whose Message is still empty are picked up. Writing Message below is what
             ' stops a log from being processed twice. Logs already marked as a bad address are
             ' skipped.
-            sSQL &= " WHERE ISNULL(SMSLog.Message,'') = '' AND StatusID <> " & clsParamVar.GetID(typConnection, "EMAILLOG_STATUS", EnumEmailLogDetailStatus.BAD_ADDRESS, ReturnTypes.TextField1, False)
+            sSQL &= " WHERE ISNULL(SMSLog.Message,'') = '' AND StatusID <> " & clsParamVar.GetID(typConnection, "EMAILLOG_STATUS", EnumEmailLogStatus.Incomplete, ReturnTypes.NumField1, False)
             dtsMessage = typConnection.dbcConnector.GetDataSet(sSQL)
 
             enuDataReturnStatus = typConnection.dbcConnector.DatasetIsEmpty(dtsMessage)
@@ -92,11 +92,11 @@ Public Class clsSendSMS
                         ' A log with no usable recipients is still given its message text, so the
                         ' empty-Message filter does not select it again.
                         If lstRecipients.Count = 0 Then
-                            sSQL = "UPDATE SMSLog SET StatusID = " & clsParamVar.GetID(typConnection, "EMAILLOG_STATUS", EnumEmailLogDetailStatus.BAD_ADDRESS, ReturnTypes.TextField1, False)
+                            sSQL = "UPDATE SMSLog SET StatusID = " & clsParamVar.GetID(typConnection, "EMAILLOG_STATUS", EnumEmailLogStatus.Incomplete, ReturnTypes.NumField1, False)
                             sSQL &= " , LastUpdated = GetDate(), ErrorMessage = 'No recipients found.', Message = " & typConnection.dbcConnector.Str2SQL(sMessage)
                             sSQL &= " WHERE ID = " & drwRow("ID")
                         Else
-                            sSQL = "UPDATE SMSLog SET StatusID = " & clsParamVar.GetID(typConnection, "EMAILLOG_STATUS", EnumEmailLogDetailStatus.Pending, ReturnTypes.TextField1, False)
+                            sSQL = "UPDATE SMSLog SET StatusID = " & clsParamVar.GetID(typConnection, "EMAILLOG_STATUS", EnumEmailLogStatus.Pending, ReturnTypes.NumField1, False)
                             sSQL &= " , LastUpdated = GetDate(), Message = " & typConnection.dbcConnector.Str2SQL(sMessage)
                             sSQL &= " WHERE ID = " & drwRow("ID")
 
@@ -108,7 +108,7 @@ Public Class clsSendSMS
                                 sSQL &= " BEGIN "
                                 sSQL &= " INSERT INTO SMSLogLine(SMSLogID, TelephoneNo, StatusID, LastUserID, LastUpdated) "
                                 sSQL &= " VALUES(" & drwRow("ID") & ", " & typConnection.dbcConnector.Str2SQL(sRecipient)
-                                sSQL &= ", " & clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", EnumEmailLogDetailStatus.Pending, ReturnTypes.TextField1, False)
+                                sSQL &= ", " & clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", EnumEmailLogDetailStatus.Pending, ReturnTypes.NumField1, False)
                                 sSQL &= ", " & typConnection.chlHandler.UserID & ", GetDate())"
                                 sSQL &= " END "
                             Next
@@ -200,7 +200,7 @@ Public Class clsSendSMS
                 End If
                 If lstRecipients.Count <= 0 Then
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, "Unable to determine notification receivers, please ensure debtor and sender/receiver phone sms details are correctly setup.", MsgBoxStyle.Critical)
-                    sSQL = "UPDATE SMSLog SET ErrorMessage = 'Unable to determine notification recipients', StatusID = " & clsParamVar.GetID(typConnection, "EMAILLOG_STATUS", EnumEmailLogDetailStatus.BAD_ADDRESS, ReturnTypes.TextField1, False)
+                    sSQL = "UPDATE SMSLog SET ErrorMessage = 'Unable to determine notification recipients', StatusID = " & clsParamVar.GetID(typConnection, "EMAILLOG_STATUS", EnumEmailLogStatus.Incomplete, ReturnTypes.NumField1, False)
                     sSQL &= ", LastUpdated = GetDate() WHERE ID = " & lSMSLogID
                     typConnection.dbcConnector.ExecSQL(sSQL)
 
@@ -212,7 +212,7 @@ Public Class clsSendSMS
 
                 If lngRecipientQueryID = 0 Then
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, "Unable to determine receivers, please configure export_mailing_type with a receiver SQL", MsgBoxStyle.Critical)
-                    sSQL = "UPDATE SMSLog SET ErrorMessage = 'Unable to determine recipients', StatusID = " & clsParamVar.GetID(typConnection, "EMAILLOG_STATUS", EnumEmailLogDetailStatus.BAD_ADDRESS, ReturnTypes.TextField1, False)
+                    sSQL = "UPDATE SMSLog SET ErrorMessage = 'Unable to determine recipients', StatusID = " & clsParamVar.GetID(typConnection, "EMAILLOG_STATUS", EnumEmailLogStatus.Incomplete, ReturnTypes.NumField1, False)
                     sSQL &= ", LastUpdated = GetDate() WHERE ID = " & lSMSLogID
                     typConnection.dbcConnector.ExecSQL(sSQL)
 
@@ -235,7 +235,7 @@ Public Class clsSendSMS
                             Return False
 
                         Case TrueFalseErrorType.True
-                            sSQL = "UPDATE SMSLog SET ErrorMessage = 'Unable to determine recipients', StatusID = " & clsParamVar.GetID(typConnection, "EMAILLOG_STATUS", EnumEmailLogDetailStatus.BAD_ADDRESS, ReturnTypes.TextField1, False)
+                            sSQL = "UPDATE SMSLog SET ErrorMessage = 'Unable to determine recipients', StatusID = " & clsParamVar.GetID(typConnection, "EMAILLOG_STATUS", EnumEmailLogStatus.Incomplete, ReturnTypes.NumField1, False)
                             sSQL &= ", LastUpdated = GetDate() WHERE ID = " & lSMSLogID
                             typConnection.dbcConnector.ExecSQL(sSQL)
 
@@ -326,8 +326,8 @@ Public Class clsSendSMS
             sSQL &= " INNER JOIN SMSLogLine ON SMSLogLine.SMSLogID = SMSLog.ID "
             sSQL &= " INNER JOIN Param AS P_Setup ON P_Setup.ID = SMSTemplate.SMSSetupID "
             sSQL &= " INNER JOIN Param AS P_Provider ON P_Provider.ID = P_Setup.NumField1 "
-            sSQL &= " WHERE SMSLog.StatusID = " & clsParamVar.GetID(typConnection, "EMAILLOG_STATUS", EnumEmailLogDetailStatus.Pending, ReturnTypes.TextField1, False)
-            sSQL &= " AND SMSLogLine.StatusID = " & clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", EnumEmailLogDetailStatus.Pending, ReturnTypes.TextField1, False)
+            sSQL &= " WHERE SMSLog.StatusID = " & clsParamVar.GetID(typConnection, "EMAILLOG_STATUS", EnumEmailLogStatus.Pending, ReturnTypes.NumField1, False)
+            sSQL &= " AND SMSLogLine.StatusID = " & clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", EnumEmailLogDetailStatus.Pending, ReturnTypes.NumField1, False)
             ' Only logs created in the last 12 hours are sent. Older pending logs stay pending and
             ' are never picked up here.
             sSQL &= " AND SMSLog.CreateDate >= DATEADD(hh,-12,GETDATE()) "

@@ -89,12 +89,12 @@ Public Class MessagingServerTests
         Insert("INSERT INTO [ClientPreferences] ([FieldName], [DefaultID]) VALUES ('PROCESS_SMS_REQUESTS', @Yes)", New Hashtable From {{"@Yes", ParamID("YESNO", 1)}})
         ' Saved as its screens save them: the lists read so far in this process are read again.
         DBStructure.clsParamVar.Reset(Client.Mod_Start.gtypConnection)
-        ' A manifest of two consignments, each receiver with a mobile number.
+        ' A manifest of three consignments, two receivers with a mobile number and one with a landline only.
         Dim lManifestID As Long = Insert("INSERT INTO [TMS_Manifest] ([ManifestNumber]) VALUES ('MSMS1')")
         Dim lstLines As New List(Of Long)
-        For Each lConsignmentID As Long In {9101, 9102}
+        For Each lConsignmentID As Long In {9101, 9102, 9103}
             lstLines.Add(Insert("INSERT INTO [TMS_ManifestLine] ([ManifestID], [ConsignmentID]) VALUES (@Manifest, @Consignment)", New Hashtable From {{"@Manifest", lManifestID}, {"@Consignment", lConsignmentID}}))
-            Insert("INSERT INTO [Telephone] ([ReferenceID], [TelephoneNo]) VALUES (@Consignment, @Number)", New Hashtable From {{"@Consignment", lConsignmentID}, {"@Number", "0412 00" & lConsignmentID}})
+            Insert("INSERT INTO [Telephone] ([ReferenceID], [TelephoneNo]) VALUES (@Consignment, @Number)", New Hashtable From {{"@Consignment", lConsignmentID}, {"@Number", If(lConsignmentID = 9103, "02 9000 9103", "0412 00" & lConsignmentID)}})
         Next
 
         Using typProvider As New SmsProvider.SmsProvider(cSmsPort)
@@ -116,6 +116,9 @@ Public Class MessagingServerTests
             ' The manifest's lines are marked notified (MANIFEST_SMS_STATUS 1).
             Assert.True(ServerTests.WaitFor(Function() Connector.GetDataSet("SELECT [SMSStatusID] FROM [TMS_ManifestLine] WHERE [ManifestID] = @Manifest", "Table", htManifest).Tables(0).Rows.Cast(Of DataRow).
                                                       Count(Function(r) CLng(r(0)) = ParamID("MANIFEST_SMS_STATUS", EnumManifestSmsStatus.ManifestNotifySent)) = 2))
+            ' The logs: the two sent Complete, the landline's without a number to send to Incomplete (its bad address).
+            Assert.Equal({ParamID("EMAILLOG_STATUS", EnumEmailLogStatus.Complete), ParamID("EMAILLOG_STATUS", EnumEmailLogStatus.Complete), ParamID("EMAILLOG_STATUS", EnumEmailLogStatus.Incomplete)},
+                         Connector.GetDataSet("SELECT [StatusID] FROM [SMSLog] WHERE [DocumentID] = @Manifest ORDER BY [DocumentID_2]", "Table", htManifest).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) CLng(r(0))))
         End Using
     End Sub
 
