@@ -13093,6 +13093,12 @@ INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MANIF
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MANIFEST_SMS_STATUS', '2', 'Manifest next job sent', 2)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MANIFEST_SMS_STATUS', '3', 'Manifest next job failed', 3)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES ('AUTO_NUMBER', 'EMAIL_LOG_HEADER', 'E-mail log number', 6, 1, 'EmailLogHeader', 'RunningNo', 'EL')
+-- The mailing type of an event's notification e-mail (clsEvent gives Generic to the event types with
+-- no type of their own) and its merge query (TextField1), to which clsMailMerge adds WHERE [ID] = the
+-- notification's ID; it gives the template <<CONSIGNMENT_NUMBER>>, the event's consignment's number.
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField1]) VALUES ('EXPORT_MAILING_TYPE', 'GENERIC', 'Generic', 302, 'EXPORT_MAILING_GENERIC')
+INSERT INTO [SQL_Statements] ([Name], [SQL_Statement]) VALUES ('EXPORT_MAILING_GENERIC', 'SELECT * FROM (SELECT [Notification].[ID], [TMS_Consignment].[Consignment_Number]
+ FROM [Notification] INNER JOIN [Event] ON [Event].[ID] = [Notification].[EventID] LEFT JOIN [TMS_Consignment] ON [TMS_Consignment].[ID] = [Event].[ConsignmentID]) AS [N]')
 GO
 
 -- The report formats and outputs a report item's forms report format names (clsLANTAVIAForms:

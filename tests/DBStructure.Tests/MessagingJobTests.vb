@@ -105,8 +105,9 @@ Public Class MessagingJobTests
             ' data query, the e-mail delivery and the debtor's event set-up with its e-mail template.
             Dim lTypeIDs As Long() = AddConsignmentEventTypes("SELECT [ID] AS [DebtorID], %ConsignmentID% AS [ConsignmentID] FROM [Debtor] WHERE [DebtorNo] = 'D100'", "EMAIL", eNotificationDeliveryType.Email, "PDF", eNotificationDataType.PDF)
             Dim lEventTypeID As Long = lTypeIDs(0), lDeliveryTypeID As Long = lTypeIDs(1), lDataTypeID As Long = lTypeIDs(2)
-            ' The template's receiver type is one the debtor has no address of: its default address is taken.
-            Assert.True(.ExecSQL("INSERT INTO [EmailDocumentTemplate] ([TemplateName], [Subject], [Active], [ReceiverEmailTypeID]) VALUES ('Consignment created', 'Your consignment', 1, 7)"))
+            ' The template (of the events' mailing type, Generic) has a receiver type the debtor has no address of: its default address is taken.
+            Assert.True(.ExecSQL("INSERT INTO [EmailDocumentTemplate] ([TemplateName], [TemplateForID], [Subject], [Active], [ReceiverEmailTypeID]) VALUES ('Consignment created', @Generic, 'Your consignment', 1, 7)",
+                                 New Hashtable From {{"@Generic", Scalar("SELECT [ID] FROM [Param] WHERE [Param] = 'EXPORT_MAILING_TYPE' AND [NumField1] = 302")}}))
             Dim lEmailTemplateID As Long = .Identity
             For Each lSetupDebtorID As Long In {_lDebtorID, _lDebtorID + 1}
                 Assert.True(.ExecSQL("INSERT INTO [EventSetup] ([DebtorID], [EventTypeID], [DataTypeID], [DeliveryTypeID], [EmailTemplateID]) VALUES (@Debtor, @EventType, @DataType, @DeliveryType, @Template)",

@@ -71,6 +71,53 @@ Public Class MessagingServerTests
     End Sub
 
     <Fact>
+    Public Sub TwoConsignmentEventsAreEmailedAsNotificationsToTheirDebtorsByTheMailServer()
+        ' The set-up screens' rows: events and notifications on, the consignment-created event type with
+        ' its data query, the e-mail delivery, the generic notification template, and per debtor its
+        ' address, its consignment and its event set-up.
+        For Each sPreference As String In {"ENABLE_EVENTS", "CREATE_NOTIFICATIONS", "PROCESS_NOTIFICATIONS"}
+            Insert("INSERT INTO [ClientPreferences] ([FieldName], [DefaultID]) VALUES (@Name, @Yes)", New Hashtable From {{"@Name", sPreference}, {"@Yes", ParamID("YESNO", 1)}})
+            DBStructure.clsClientPreferences.ResetPref(Client.Mod_Start.gtypConnection, sPreference)
+        Next
+        Dim sParam As String = "INSERT INTO [Param] ([Param], [Code], [NumField1], [TextField1]) VALUES (@Param, @Code, @Value, @Text)"
+        Dim lEventTypeID As Long = Insert(sParam, New Hashtable From {{"@Param", "EVENTTYPE"}, {"@Code", "CONSIGNMENT_CREATED"}, {"@Value", CInt(eEventType.ConsignmentCreated)}, {"@Text", "EVENT_NOTIFY"}})
+        Dim lDeliveryTypeID As Long = Insert(sParam, New Hashtable From {{"@Param", "NOTIFICATION_DELIVERYTYPE"}, {"@Code", "EMAIL"}, {"@Value", CInt(eNotificationDeliveryType.Email)}, {"@Text", ""}})
+        Dim lDataTypeID As Long = Insert(sParam, New Hashtable From {{"@Param", "NOTIFICATION_DATATYPE"}, {"@Code", "PDF"}, {"@Value", CInt(eNotificationDataType.PDF)}, {"@Text", ""}})
+        Insert("INSERT INTO [SQL_Statements] ([Name], [SQL_Statement]) VALUES ('EVENT_NOTIFY', 'SELECT [DebtorID], [ID] AS [ConsignmentID] FROM [TMS_Consignment] WHERE [ID] = %ConsignmentID%')")
+        Dim lTemplateID As Long = Insert("INSERT INTO [EmailDocumentTemplate] ([TemplateName], [TemplateForID], [Subject], [Sender], [Active], [TemplateContent_HTML]) VALUES ('Consignment created', @Generic, 'Consignment <<CONSIGNMENT_NUMBER>> created', 'office@example.com', 1, @Body)",
+                                         New Hashtable From {{"@Generic", ParamID("EXPORT_MAILING_TYPE", EnumEmailAndExportType.Generic)}, {"@Body", Encoding.UTF8.GetBytes("<p>Your consignment is booked.</p>")}})
+        Dim lstConsignments As New List(Of Long)
+        For Each sName As String In {"East Stores", "West Stores"}
+            Dim lDebtorID As Long = Insert("INSERT INTO [Debtor] ([DebtorNo], [DebtorName]) VALUES (@Name, @Name)", New Hashtable From {{"@Name", sName}})
+            Insert("INSERT INTO [Email] ([EmailTypeID], [ReferenceID], [ReferenceType], [EmailAddress], [IsDefault]) VALUES (0, @Debtor, @Type, @Address, 1)",
+                   New Hashtable From {{"@Debtor", lDebtorID}, {"@Type", CInt(ReferenceType.Debtor)}, {"@Address", sName.Split(" "c)(0).ToLower & "@stores.example"}})
+            lstConsignments.Add(Insert("INSERT INTO [TMS_Consignment] ([Consignment_Number], [DebtorID]) VALUES (@No, @Debtor)", New Hashtable From {{"@No", "CN" & sName(0)}, {"@Debtor", lDebtorID}}))
+            Insert("INSERT INTO [EventSetup] ([DebtorID], [EventTypeID], [DataTypeID], [DeliveryTypeID], [EmailTemplateID]) VALUES (@Debtor, @EventType, @DataType, @DeliveryType, @Template)",
+                   New Hashtable From {{"@Debtor", lDebtorID}, {"@EventType", lEventTypeID}, {"@DataType", lDataTypeID}, {"@DeliveryType", lDeliveryTypeID}, {"@Template", lTemplateID}})
+        Next
+        DBStructure.clsParamVar.Reset(Client.Mod_Start.gtypConnection)
+
+        Dim tcpListener As New TcpListener(IPAddress.Loopback, cSmtpPort)
+        tcpListener.Start()
+        Try
+            Dim tskMail As Task(Of String) = Task.Run(Function() ServerTests.ReceiveOneMail(tcpListener) & ServerTests.ReceiveOneMail(tcpListener))
+            For Each lConsignmentID As Long In lstConsignments
+                Assert.True(DBStructure.clsEvent.CreateConsignmentEvent(eEventType.ConsignmentCreated, lConsignmentID, 0, 0, Guid.NewGuid, Client.Mod_Start.gtypConnection))
+            Next
+            Assert.Equal(2, DBStructure.clsCreateNotification.CreateNotifications(Client.Mod_Start.gtypConnection).NotificationsCreated)
+            Assert.Equal(2, DBStructure.clsProcessNotification.ProcessNotifications(Client.Mod_Start.gtypConnection).NotificationsProcessed)
+            Call New SystemFunction.clsMailServer().Start()
+
+            Assert.True(tskMail.Wait(30000), Client.Mod_Start.gchlHandler.GetMessageHistory())
+            Assert.Contains("RCPT TO:<east@stores.example>", tskMail.Result)
+            Assert.Contains("RCPT TO:<west@stores.example>", tskMail.Result)
+            Assert.Contains("Subject: Consignment CNW created", tskMail.Result)
+        Finally
+            tcpListener.Stop()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub TwoSmsOfAManifestAreSentByTheServersSmsTaskToTheProviderAndTheLinesMarked()
         ' The SMS set-up screens' rows: the provider and its set-up (this machine's stand-in), the
         ' manifest document type with its merge query (named by TextField1) and recipients query
