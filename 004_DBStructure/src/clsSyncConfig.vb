@@ -153,7 +153,7 @@ Public Class clsSyncConfig
             For Each drDataRow As DataRow In sSyncConfigTable.Rows
                 Dim typFullSyncConfig As New cls_SyncConfig
                 typFullSyncConfig = GetSyncConfigSingle(typConnection, drDataRow)
-                lstSyncConfigs.Add(typFullSyncConfig)
+                If typFullSyncConfig IsNot Nothing Then lstSyncConfigs.Add(typFullSyncConfig)
             Next
             ' add dependants
             AddDependants(typConnection, lstSyncConfigs)
@@ -175,6 +175,7 @@ Public Class clsSyncConfig
                 typSyncConfig.SyncConfigObjectType = objObjectHandler.Unwrap.GetType
             Else
                 typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, "Unable to retrieve class object for " & typSyncConfig.FullClassName, MsgBoxStyle.Critical)
+                Return Nothing
             End If
             typSyncConfig = GetSyncConfigInstance(typConnection, typSyncConfig)
             ' Setup Class reflection
@@ -317,7 +318,7 @@ Public Class clsSyncConfig
             If typSyncConfig.SyncConfigType = SyncConfigType.SyncClass Then
                 objObjectHandler = Activator.CreateInstance("DBStructure", "DBStructure.clsSync")
             ElseIf typSyncConfig.SyncConfigType = SyncConfigType.ParamClass Then
-                objObjectHandler = Activator.CreateInstance("DBStructure", "cls_ParamSync")
+                objObjectHandler = Activator.CreateInstance("DBStructure", "DBStructure.cls_ParamSync")
             End If
             If objObjectHandler IsNot Nothing Then
                 typSyncConfig.SyncConfigClassMethod = CType(objObjectHandler.Unwrap(), ISyncConfigMethod)

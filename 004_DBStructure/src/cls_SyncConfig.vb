@@ -435,7 +435,7 @@ Public Class cls_SyncConfig
     Public ReadOnly Property SyncClassType() As String
         Get
             If FullClassName.ToUpper.StartsWith("PARAM.".ToUpper) Then
-                Return "cls_ParamSync"
+                Return "DBStructure.cls_ParamSync"
             Else
                 Return FullClassName
             End If

@@ -5,45 +5,46 @@ namespace LANTAVIA.Entities
 {
     /// <summary>
     /// One row of the [Param] table: a coded value of a parameter list, with its numbered text,
-    /// number, flag and date fields. GetTextField, GetNumfield, GetFlagField and GetDateField read
-    /// those fields by number, counting from 1.
+    /// number, flag and date fields (those a sync of the list copies marked cls_Sync.Field).
+    /// GetTextField, GetNumfield, GetFlagField and GetDateField read those fields by number,
+    /// counting from 1.
     /// </summary>
     public class cls_Param
     {
         public long ID { get; set; }
-        public string Param { get; set; } = "";
-        public string Code { get; set; } = "";
-        public string Description { get; set; } = "";
-        public string TextField1 { get; set; } = "";
-        public string TextField2 { get; set; } = "";
-        public string TextField3 { get; set; } = "";
-        public string TextField4 { get; set; } = "";
-        public string TextField5 { get; set; } = "";
-        public double NumField1 { get; set; }
-        public double NumField2 { get; set; }
-        public double NumField3 { get; set; }
-        public double NumField4 { get; set; }
-        public double NumField5 { get; set; }
-        public double NumField6 { get; set; }
-        public double NumField7 { get; set; }
-        public double NumField8 { get; set; }
-        public double NumField9 { get; set; }
-        public double NumField10 { get; set; }
-        public double NumField11 { get; set; }
-        public double NumField12 { get; set; }
-        public double NumField13 { get; set; }
-        public double NumField14 { get; set; }
-        public YesNoType FlagField1 { get; set; }
-        public YesNoType FlagField2 { get; set; }
-        public YesNoType FlagField3 { get; set; }
-        public YesNoType FlagField4 { get; set; }
-        public YesNoType FlagField5 { get; set; }
-        public YesNoType FlagField6 { get; set; }
-        public DateTime DateField1 { get; set; }
-        public DateTime DateField2 { get; set; }
+        [cls_Sync.Field(Sync = true)] public string Param { get; set; } = "";
+        [cls_Sync.Field(Sync = true)] public string Code { get; set; } = "";
+        [cls_Sync.Field(Sync = true)] public string Description { get; set; } = "";
+        [cls_Sync.Field(Sync = true)] public string TextField1 { get; set; } = "";
+        [cls_Sync.Field(Sync = true)] public string TextField2 { get; set; } = "";
+        [cls_Sync.Field(Sync = true)] public string TextField3 { get; set; } = "";
+        [cls_Sync.Field(Sync = true)] public string TextField4 { get; set; } = "";
+        [cls_Sync.Field(Sync = true)] public string TextField5 { get; set; } = "";
+        [cls_Sync.Field(Sync = true)] public double NumField1 { get; set; }
+        [cls_Sync.Field(Sync = true)] public double NumField2 { get; set; }
+        [cls_Sync.Field(Sync = true)] public double NumField3 { get; set; }
+        [cls_Sync.Field(Sync = true)] public double NumField4 { get; set; }
+        [cls_Sync.Field(Sync = true)] public double NumField5 { get; set; }
+        [cls_Sync.Field(Sync = true)] public double NumField6 { get; set; }
+        [cls_Sync.Field(Sync = true)] public double NumField7 { get; set; }
+        [cls_Sync.Field(Sync = true)] public double NumField8 { get; set; }
+        [cls_Sync.Field(Sync = true)] public double NumField9 { get; set; }
+        [cls_Sync.Field(Sync = true)] public double NumField10 { get; set; }
+        [cls_Sync.Field(Sync = true)] public double NumField11 { get; set; }
+        [cls_Sync.Field(Sync = true)] public double NumField12 { get; set; }
+        [cls_Sync.Field(Sync = true)] public double NumField13 { get; set; }
+        [cls_Sync.Field(Sync = true)] public double NumField14 { get; set; }
+        [cls_Sync.Field(Sync = true)] public YesNoType FlagField1 { get; set; }
+        [cls_Sync.Field(Sync = true)] public YesNoType FlagField2 { get; set; }
+        [cls_Sync.Field(Sync = true)] public YesNoType FlagField3 { get; set; }
+        [cls_Sync.Field(Sync = true)] public YesNoType FlagField4 { get; set; }
+        [cls_Sync.Field(Sync = true)] public YesNoType FlagField5 { get; set; }
+        [cls_Sync.Field(Sync = true)] public YesNoType FlagField6 { get; set; }
+        [cls_Sync.Field(Sync = true)] public DateTime DateField1 { get; set; }
+        [cls_Sync.Field(Sync = true)] public DateTime DateField2 { get; set; }
         public string Password { get; set; } = "";
         public int IsModified { get; set; }
-        public string RowBackColour { get; set; } = "";
+        [cls_Sync.Field(Sync = true)] public string RowBackColour { get; set; } = "";
         public DateTime LastUpdated { get; set; }
         public long UserID { get; set; }
 

@@ -204,6 +204,26 @@ Public Class MessagingJobTests
                      {drwSaved("ClassName"), drwSaved("GUID"), drwSaved("ChunkSizeGET"), drwSaved("ChunkSizePOST"), drwSaved("LastPostSyncID"), drwSaved("LastGetSyncID")}.Select(Function(o) o.ToString))
     End Sub
 
+    <Fact>
+    Public Sub SyncConfiguration_OfAParamList_TakesItsChangedRowsIntoAnotherDatabase()
+        ' Two sync configurations made as cls_SyncConfig: the SYNC_TEST list's, and one whose class cannot be had.
+        For Each sClassName As String In {"Param.SYNC_TEST", "DBStructure.cls_NoSuchClass"}
+            Assert.True(DBStructure.clsSyncConfig.InsertSyncConfig(New DBStructure.cls_SyncConfig With {.FullClassName = sClassName, .GUID = Guid.NewGuid, .Active = True}, gtypConnection))
+        Next
+        For Each sCode As String In {"NORTH", "SOUTH"}
+            Insert("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [GUID], [UpdateDateTimeOffset]) VALUES ('SYNC_TEST', @Code, @Description, 7, @Guid, SYSDATETIMEOFFSET())",
+                   New Hashtable From {{"@Code", sCode}, {"@Description", sCode & " depot"}, {"@Guid", Guid.NewGuid.ToString}})
+        Next
+
+        Dim typConfig As DBStructure.cls_SyncConfig = DBStructure.clsSyncConfig.GetSyncConfigs(gtypConnection).Single
+        ' The rows changed since the last sync, carried to the other database in the sync's wrapper as JSON.
+        Dim typChanged As New LANTAVIA.Entities.cls_Sync.SyncResultWrapper With {.Data = typConfig.SyncConfigClassMethod.GetDataToSync(gtypConnection, typConfig, 0, Guid.Empty, 0, New List(Of LANTAVIA.Entities.cls_Sync.SyncFilter), typConfig.LastGetSyncDateTime, False)}
+        typChanged = Newtonsoft.Json.JsonConvert.DeserializeObject(Of LANTAVIA.Entities.cls_Sync.SyncResultWrapper)(Newtonsoft.Json.JsonConvert.SerializeObject(typChanged))
+        StartWithNewDatabase("MessagingJobTestSyncTarget")
+        Assert.All(typConfig.SyncConfigClassMethod.SyncUpdate(gtypConnection, typChanged.Data.Data, typConfig, False), Sub(r) Assert.True(r.IsSuccessful, r.Message))
+        Assert.Equal({"SYNC_TEST|NORTH|NORTH depot|7", "SYNC_TEST|SOUTH|SOUTH depot|7"}, ReadLines("SELECT [Param], [Code], [Description], [NumField1] FROM [Param] WHERE [Param] = 'SYNC_TEST' ORDER BY [Code]"))
+    End Sub
+
     Private Shared Function Run(ByVal sProgram As String, ByVal sArguments As String) As String
         Using prcTool As Process = Process.Start(New ProcessStartInfo(sProgram, sArguments) With {.UseShellExecute = False, .RedirectStandardOutput = True})
             Dim sOutput As String = prcTool.StandardOutput.ReadToEnd
