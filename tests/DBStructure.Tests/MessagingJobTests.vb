@@ -105,8 +105,9 @@ Public Class MessagingJobTests
             ' data query, the e-mail delivery and the debtor's event set-up with its e-mail template.
             Dim lTypeIDs As Long() = AddConsignmentEventTypes("SELECT [ID] AS [DebtorID], %ConsignmentID% AS [ConsignmentID] FROM [Debtor] WHERE [DebtorNo] = 'D100'", "EMAIL", eNotificationDeliveryType.Email, "PDF", eNotificationDataType.PDF)
             Dim lEventTypeID As Long = lTypeIDs(0), lDeliveryTypeID As Long = lTypeIDs(1), lDataTypeID As Long = lTypeIDs(2)
-            ' The template's receiver type is one the debtor has no address of: its default address is taken.
-            Assert.True(.ExecSQL("INSERT INTO [EmailDocumentTemplate] ([TemplateName], [Subject], [Active], [ReceiverEmailTypeID]) VALUES ('Consignment created', 'Your consignment', 1, 7)"))
+            ' The template (of the events' mailing type, Generic) has a receiver type the debtor has no address of: its default address is taken.
+            Assert.True(.ExecSQL("INSERT INTO [EmailDocumentTemplate] ([TemplateName], [TemplateForID], [Subject], [Active], [ReceiverEmailTypeID]) VALUES ('Consignment created', @Generic, 'Your consignment', 1, 7)",
+                                 New Hashtable From {{"@Generic", Scalar("SELECT [ID] FROM [Param] WHERE [Param] = 'EXPORT_MAILING_TYPE' AND [NumField1] = 302")}}))
             Dim lEmailTemplateID As Long = .Identity
             For Each lSetupDebtorID As Long In {_lDebtorID, _lDebtorID + 1}
                 Assert.True(.ExecSQL("INSERT INTO [EventSetup] ([DebtorID], [EventTypeID], [DataTypeID], [DeliveryTypeID], [EmailTemplateID]) VALUES (@Debtor, @EventType, @DataType, @DeliveryType, @Template)",
@@ -201,6 +202,26 @@ Public Class MessagingJobTests
         Assert.Equal(CLng(drwSaved("ID")), CLng(tblConfigs.Rows(0)("ID")))
         Assert.Equal({"DBStructure.cls_ParamSync", sGuid, "100", "50", "0", "0"},
                      {drwSaved("ClassName"), drwSaved("GUID"), drwSaved("ChunkSizeGET"), drwSaved("ChunkSizePOST"), drwSaved("LastPostSyncID"), drwSaved("LastGetSyncID")}.Select(Function(o) o.ToString))
+    End Sub
+
+    <Fact>
+    Public Sub SyncConfiguration_OfAParamList_TakesItsChangedRowsIntoAnotherDatabase()
+        ' Two sync configurations made as cls_SyncConfig: the SYNC_TEST list's, and one whose class cannot be had.
+        For Each sClassName As String In {"Param.SYNC_TEST", "DBStructure.cls_NoSuchClass"}
+            Assert.True(DBStructure.clsSyncConfig.InsertSyncConfig(New DBStructure.cls_SyncConfig With {.FullClassName = sClassName, .GUID = Guid.NewGuid, .Active = True}, gtypConnection))
+        Next
+        For Each sCode As String In {"NORTH", "SOUTH"}
+            Insert("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [GUID], [UpdateDateTimeOffset]) VALUES ('SYNC_TEST', @Code, @Description, 7, @Guid, SYSDATETIMEOFFSET())",
+                   New Hashtable From {{"@Code", sCode}, {"@Description", sCode & " depot"}, {"@Guid", Guid.NewGuid.ToString}})
+        Next
+
+        Dim typConfig As DBStructure.cls_SyncConfig = DBStructure.clsSyncConfig.GetSyncConfigs(gtypConnection).Single
+        ' The rows changed since the last sync, carried to the other database in the sync's wrapper as JSON.
+        Dim typChanged As New LANTAVIA.Entities.cls_Sync.SyncResultWrapper With {.Data = typConfig.SyncConfigClassMethod.GetDataToSync(gtypConnection, typConfig, 0, Guid.Empty, 0, New List(Of LANTAVIA.Entities.cls_Sync.SyncFilter), typConfig.LastGetSyncDateTime, False)}
+        typChanged = Newtonsoft.Json.JsonConvert.DeserializeObject(Of LANTAVIA.Entities.cls_Sync.SyncResultWrapper)(Newtonsoft.Json.JsonConvert.SerializeObject(typChanged))
+        StartWithNewDatabase("MessagingJobTestSyncTarget")
+        Assert.All(typConfig.SyncConfigClassMethod.SyncUpdate(gtypConnection, typChanged.Data.Data, typConfig, False), Sub(r) Assert.True(r.IsSuccessful, r.Message))
+        Assert.Equal({"SYNC_TEST|NORTH|NORTH depot|7", "SYNC_TEST|SOUTH|SOUTH depot|7"}, ReadLines("SELECT [Param], [Code], [Description], [NumField1] FROM [Param] WHERE [Param] = 'SYNC_TEST' ORDER BY [Code]"))
     End Sub
 
     Private Shared Function Run(ByVal sProgram As String, ByVal sArguments As String) As String
