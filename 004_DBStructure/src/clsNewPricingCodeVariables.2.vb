@@ -244,6 +244,7 @@ Partial Public Class clsNewPricingCodeVariables
                             If _drMatchedRow.Table.Columns.Contains("QtyFrom") Then
                                 .QtyFrom = Val(_drMatchedRow("QtyFrom").ToString)
                                 .QtyTo = Val(_drMatchedRow("QtyTo").ToString)
+                                .QtyBreaks = clsPricingQuantityBreak.GetPricingQuantityBreak_ByPricingEffectiveID(.PricingEffectiveID, _typConnection)
                             End If
                         End With
                         eResult = TrueFalseErrorType.True

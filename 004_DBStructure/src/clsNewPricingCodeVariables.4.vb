@@ -532,14 +532,15 @@ Partial Public Class clsNewPricingCodeVariables
             ' the highest PricingTableLineNumber.
             For Each clsPricing As cls_PricingTable In CodeTablesList
                 Select Case clsPricing.TableTypeEnum
-                    ' Depot_To, Depot_From, DebtorTable and BestRoute are always excluded from
-                    ' matching.
+                    ' Depot_To, Depot_From and BestRoute are always excluded from matching. The
+                    ' debtor table matches the customer's own row, else the standard row (customer
+                    ' blank), as the pricing header by debtor does.
                     Case enumPricingTableType.ToDepot
                         TableSearchSettings(clsPricing.PricingTableLineNumber - 1) = EnumSearchSettings.SearchSetting_CriteriaNotSet
                     Case enumPricingTableType.FromDepot
                         TableSearchSettings(clsPricing.PricingTableLineNumber - 1) = EnumSearchSettings.SearchSetting_CriteriaNotSet
                     Case enumPricingTableType.Debtor
-                        TableSearchSettings(clsPricing.PricingTableLineNumber - 1) = EnumSearchSettings.SearchSetting_CriteriaNotSet
+                        TableSearchSettings(clsPricing.PricingTableLineNumber - 1) = EnumSearchSettings.SearchSetting_SearchForNotTypedOrDefault
                     Case enumPricingTableType.BestRoute
                         TableSearchSettings(clsPricing.PricingTableLineNumber - 1) = EnumSearchSettings.SearchSetting_CriteriaNotSet
                     Case Else

@@ -111,7 +111,7 @@ Partial Public Class clsNewPricingCodeVariables : Implements INewPricingCodeVari
 
                 Case enumPricingTableType.ProductType, enumPricingTableType._Servicelocation, enumPricingTableType._ContentGroup,
                     enumPricingTableType._Supplier, enumPricingTableType._VehicleMakeModel, enumPricingTableType._TimesActive,
-                    enumPricingTableType._VehicleClass
+                    enumPricingTableType._VehicleClass, enumPricingTableType.TransportContractor
                     'Code 1
                     typColumnInfo = New cls_TableSQLInfo
                     typColumnInfo.GeneralType = enumGeneralFieldType.NotSpecified

@@ -283,26 +283,26 @@ Partial Public Class clsTMS_Manifest
             If SetManifestToInTransit Then
                 ' Delivery and direct delivery lines need separate calls. Each call moves
                 ' Cancelled In Transit lines back to Active for one manifest type.
-                sSQL = GetSQL_SetManifestLinesTrackingStatusTo(manifestlist, e_TrackingStatus.CancelledInTransit, e_TrackingStatus.Active, e_ManifestType.Delivery, typConnection)
+                sSQL = GetSQL_SetManifestLinesTrackingStatusTo(manifestlist, e_TrackingStatus.Active, e_TrackingStatus.CancelledInTransit, e_ManifestType.Delivery, typConnection)
                 SetManifestToInTransit = typConnection.dbcConnector.ExecTransaction(sSQL)
             End If
 
             'Set To InTransit all manifest lines in Cancelled In Transit.
             If SetManifestToInTransit Then
-                sSQL = GetSQL_SetManifestLinesTrackingStatusTo(manifestlist, e_TrackingStatus.CancelledInTransit, e_TrackingStatus.Active, e_ManifestType.DirectDel, typConnection)
+                sSQL = GetSQL_SetManifestLinesTrackingStatusTo(manifestlist, e_TrackingStatus.Active, e_TrackingStatus.CancelledInTransit, e_ManifestType.DirectDel, typConnection)
                 SetManifestToInTransit = typConnection.dbcConnector.ExecTransaction(sSQL)
             End If
 
             'Set pending cancellation manifest lines to Completed 
             If SetManifestToInTransit Then
-                sSQL = GetSQL_SetManifestLinesTrackingStatusTo(manifestlist, e_TrackingStatus.PendingCancellation, e_TrackingStatus.Completed, e_ManifestType.PickUp, typConnection)
+                sSQL = GetSQL_SetManifestLinesTrackingStatusTo(manifestlist, e_TrackingStatus.Completed, e_TrackingStatus.PendingCancellation, e_ManifestType.PickUp, typConnection)
                 SetManifestToInTransit = typConnection.dbcConnector.ExecTransaction(sSQL)
             End If
 
             'Set pickups back to Active
             If SetManifestToInTransit Then
                 ' Partially completed pickups return to Partial Active rather than Active.
-                sSQL = GetSQL_SetManifestLinesTrackingStatusTo(manifestlist, e_TrackingStatus.PartialCompleted, e_TrackingStatus.PartialActive, e_ManifestType.PickUp, typConnection)
+                sSQL = GetSQL_SetManifestLinesTrackingStatusTo(manifestlist, e_TrackingStatus.PartialActive, e_TrackingStatus.PartialCompleted, e_ManifestType.PickUp, typConnection)
                 SetManifestToInTransit = typConnection.dbcConnector.ExecTransaction(sSQL)
             End If
 

@@ -333,7 +333,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                     typPricingCode.AssignToPricingSearch(typWeightSrch, enumPricingTableType.None)
                     'make sure it contains pricing using the search date of the consignment note
                     typWeightSrch.SearchDate = clsTransportPricingCommon.GetConsignmentPricingDate(typConsignment, _typConnection)
-                    typWeightSrch.SearchQuantity = 0
+                    typWeightSrch.SearchQuantity = CDbl(decWeightChargeQty)     'the consignment's charged weight picks its break
                     eTrueFalseError = typPricingCode.SearchPricingValues(typWeightSrch, True, True, bLineContainsCube)         'query for dimension pricing values but continue regardless of if any charges are found
                     'Check if there is a successful result
                     If eTrueFalseError = TrueFalseErrorType.True Then

@@ -87,13 +87,19 @@ Public Class TransportJobTests
 
     ''' <summary>
     ''' A price card on the seed's pricing code sCode for the value lValue of its first table: one
-    ''' rate a unit (a kilogram, an item) from quantity 0.
+    ''' rate a unit (a kilogram, an item) from quantity 0, then for each pair of aBreaks the quantity
+    ''' its break starts at and its rate.
     ''' </summary>
-    Private Shared Sub AddPriceCard(ByVal sCode As String, ByVal lValue As Long, ByVal decRate As Decimal)
+    Private Shared Sub AddPriceCard(ByVal sCode As String, ByVal lValue As Long, ByVal decRate As Decimal, ByVal ParamArray aBreaks() As Decimal)
         Dim lHeaderID As Long = Insert("INSERT INTO [PricingHeader] ([PricingCodeID], [PricingTableID_1]) SELECT [ID], @Value FROM [Param] WHERE [Param] = 'PRICING_CODE' AND [Code] = @Code",
                                      New Hashtable From {{"@Code", sCode}, {"@Value", lValue}})
         Dim lDateID As Long = Insert("INSERT INTO [PricingEffectiveDate] ([PricingHeaderID], [EffectiveDate]) VALUES (@Header, '2020-01-01')", New Hashtable From {{"@Header", lHeaderID}})
-        Insert("INSERT INTO [PricingQuantityBreak] ([PricingEffectiveDateID], [QtyFrom], [QtyTo], [ValuePerUnit]) VALUES (@Date, 0, 2147483647, @Rate)", New Hashtable From {{"@Date", lDateID}, {"@Rate", decRate}})
+        Dim aFrom() As Decimal = {0D}.Concat(aBreaks.Where(Function(d, i) i Mod 2 = 0)).ToArray
+        Dim aRates() As Decimal = {decRate}.Concat(aBreaks.Where(Function(d, i) i Mod 2 = 1)).ToArray
+        For i As Integer = 0 To aFrom.Length - 1
+            Insert("INSERT INTO [PricingQuantityBreak] ([PricingEffectiveDateID], [QtyFrom], [QtyTo], [ValuePerUnit]) VALUES (@Date, @From, @To, @Rate)",
+                   New Hashtable From {{"@Date", lDateID}, {"@From", aFrom(i)}, {"@To", If(i < aFrom.Length - 1, aFrom(i + 1), 2147483647D)}, {"@Rate", aRates(i)}})
+        Next
     End Sub
 
     ''' <summary>
@@ -117,14 +123,14 @@ Public Class TransportJobTests
         Return lSubcontractorID
     End Function
 
-    ''' <summary>A consignment of the first customer from Sydney to Melbourne: 3 cartons of 40 kg and a pallet of 200 kg.</summary>
-    Private Shared Function BookTwoLines() As cls_TMS_Consignment
-        Dim typConsignment As New cls_TMS_Consignment With {.Consignment_Date = Today, .PickupDate = Today, .DeliveryDate = Today.AddDays(1), .DebtorID = 1, .SenderName = "Sender", .ReceiverName = "Receiver",
+    ''' <summary>A consignment of the customer lDebtorID from Sydney to Melbourne: 3 cartons of dFirst kg and a pallet of dSecond kg.</summary>
+    Private Shared Function BookTwoLines(Optional ByVal lDebtorID As Long = 1, Optional ByVal dFirst As Double = 40, Optional ByVal dSecond As Double = 200) As cls_TMS_Consignment
+        Dim typConsignment As New cls_TMS_Consignment With {.Consignment_Date = Today, .PickupDate = Today, .DeliveryDate = Today.AddDays(1), .DebtorID = lDebtorID, .SenderName = "Sender", .ReceiverName = "Receiver",
                                                             .SenderAddress = New cls_Address With {.Address = "1 George St", .Suburb = "Sydney", .Postcode = "2000"},
                                                             .ReceiverAddress = New cls_Address With {.Address = "1 Collins St", .Suburb = "Melbourne", .Postcode = "3000"},
                                                             .SenderAreaID = 1, .ReceiverAreaID = 2, .EnteredByID = gchlHandler.UserID, .DateEntered = Now, .LastUserID = gchlHandler.UserID, .LastUpdated = Now,
-                                                            .ConsignmentLines = {New cls_TMS_ConsignmentLine With {.LineNumber = "1", .Description = "Cartons", .Items = 3, .Weight = 40},
-                                                                                 New cls_TMS_ConsignmentLine With {.LineNumber = "2", .Description = "Pallet", .Items = 1, .Weight = 200}}}
+                                                            .ConsignmentLines = {New cls_TMS_ConsignmentLine With {.LineNumber = "1", .Description = "Cartons", .Items = 3, .Weight = dFirst},
+                                                                                 New cls_TMS_ConsignmentLine With {.LineNumber = "2", .Description = "Pallet", .Items = 1, .Weight = dSecond}}}
         clsConsignment.PopulateAreaDepots(typConsignment, gtypConnection, False)
         Assert.True(clsConsignment.InsertConsignment(typConsignment, gtypConnection))
         Return clsConsignment.GetConsignment(typConsignment.ID, gtypConnection, False, True)
@@ -151,6 +157,42 @@ Public Class TransportJobTests
         Assert.Equal(20D, clsConsignmentCost.GetTMS_ConsignmentCost(typConsignment.ID, False, gtypConnection).SubContractorCost)
         Dim sMessages As String = gchlHandler.GetMessageHistory()
         Assert.True(sMessages = "", sMessages)
+    End Sub
+
+    <Fact>
+    Public Sub Freight_IsPricedAtTheBreakOfTheConsignmentsWeight()
+        StartOnNewDatabase("TransportBreaksTest")
+        SetUpCustomerAndCarrier()
+        ' Per kilogram: under 100 kg 0.80, from 100 kg 0.50, from 500 kg 0.30.
+        AddPriceCard("GENERAL", Insert("INSERT INTO [Debtor] ([DebtorNo], [DebtorName]) VALUES ('ACME', 'Acme')"), 0.8D, 100D, 0.5D, 500D, 0.3D)
+        Dim typLight As cls_TMS_Consignment = BookTwoLines(2, 40, 200)
+        Dim typHeavy As cls_TMS_Consignment = BookTwoLines(2, 400, 300)
+
+        Assert.True(clsPricingInstance.GetConsignmentPricing(gtypConnection).ConsignmentPricing(typLight))
+        Assert.True(clsPricingInstance.GetConsignmentPricing(gtypConnection).ConsignmentPricing(typHeavy))
+
+        Assert.Equal({20D, 100D}, typLight.ConsignmentLines.Select(Function(l) l.LineTotal))
+        Assert.Equal({120D, 90D}, typHeavy.ConsignmentLines.Select(Function(l) l.LineTotal))
+    End Sub
+
+    <Fact>
+    Public Sub Freight_OfACustomerWithoutACard_TakesTheStandardCard_AndWithoutOneIsNotPriced()
+        StartOnNewDatabase("TransportNoCardTest")
+        SetUpCustomerAndCarrier()
+        Dim lNoCardID As Long = Insert("INSERT INTO [Debtor] ([DebtorNo], [DebtorName]) VALUES ('NOCARD', 'No card')")
+        Dim typNoCard As cls_TMS_Consignment = BookTwoLines(lNoCardID)
+        clsPricingInstance.GetConsignmentPricing(gtypConnection).ConsignmentPricing(typNoCard)
+        Assert.Equal({YesNoType.No, 0D}, {typNoCard.PricedOK, typNoCard.SubTotal})
+
+        ' The standard card (customer blank) at 0.25 a kilogram prices the customer without a card;
+        ' the first customer keeps his own 0.50.
+        AddPriceCard("GENERAL", 0, 0.25D)
+        typNoCard = BookTwoLines(lNoCardID)
+        Dim typOwnCard As cls_TMS_Consignment = BookTwoLines(1)
+        Assert.True(clsPricingInstance.GetConsignmentPricing(gtypConnection).ConsignmentPricing(typNoCard))
+        Assert.True(clsPricingInstance.GetConsignmentPricing(gtypConnection).ConsignmentPricing(typOwnCard))
+        Assert.Equal({60D, 120D}, {typNoCard.SubTotal, typOwnCard.SubTotal})
+        Assert.Equal(YesNoType.Yes, typNoCard.PricedOK)
     End Sub
 
     ''' <summary>
@@ -202,6 +244,16 @@ Public Class TransportJobTests
     End Sub
 
     <Fact>
+    Public Sub Runsheet_GoesInTransit_WithItsLinesActive()
+        StartOnNewDatabase("TransportRunsheetTest")
+        SetUpCustomerAndCarrier()
+        Dim typRunsheet As cls_TMS_Manifest = ManifestOf(BookTwoLines(), e_ManifestType.Delivery, 1, 0)
+
+        Assert.True(clsTMS_Manifest.SetManifestToInTransit(gtypConnection, typRunsheet.ID), gchlHandler.GetMessageHistory())
+        Assert.Equal(Enumerable.Repeat(CInt(e_TrackingStatus.Active), 4), LineStatuses(typRunsheet.ID))
+    End Sub
+
+    <Fact>
     Public Sub NotDeliveredItem_GoesBackInTransit_WithItsNextLegProposedAtTheRunsDepot()
         StartOnNewDatabase("TransportRedeliveryTest")
         SetUpCustomerAndCarrier()
@@ -223,6 +275,7 @@ Public Class TransportJobTests
     <Fact>
     Public Sub Manifest_IsCostedForItsCarrier()
         StartOnNewDatabase("TransportManifestCostTest")
+        Assert.True(gsecSecurity.Login("admin", "admin", False))
         Dim lSubcontractorID As Long = SetUpCustomerAndCarrier()
         Dim typManifest As cls_TMS_Manifest = ManifestOf(BookTwoLines(), e_ManifestType.Line_Haul, 2, lSubcontractorID)
 
