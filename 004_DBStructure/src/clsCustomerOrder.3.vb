@@ -124,6 +124,11 @@ Partial Public Class clsCustomerOrder
             ' call UpdateStockLevels
             If bOK Then bOK = clsProductWarehouseBatchBin.UpdateStockLevels(lstStockTransactions, typConnection, False, False, bFromServer)
 
+            ' The despatched stock is no longer committed or reserved for the order: reserved in the
+            ' dispatch bin when it all left from there, else in each batch line's own bin.
+            If bOK AndAlso Not bMovingStock Then bOK = clsCustomerOrderLine.RollbackCommitments(typCustomerOrder.ID, lstStockTransactions.Count > 0 AndAlso lstStockTransactions.TrueForAll(Function(typTrans) typTrans.BinLocationID = typCustomerOrder.DispatchBinID),
+                                                                                                 typCustomerOrder.DispatchBinID, typConnection, True)
+
             If bOK Then
                 If typCustomerOrder.IsTransfer = LANTAVIA.Enums.YesNoType.Yes Then
                     bOK = CreateTransferStockOrder(typCustomerOrder, typConnection)

@@ -52,7 +52,8 @@ Public Class WarehouseJobTests
 
     ''' <summary>
     ''' A customer order of a line per pick (dQty from the stock row of a bin, the first bin's by default),
-    ''' saved as the cross-dock order is and queued for despatch as the pick screens queue it; its ID.
+    ''' saved as the cross-dock order is, its stock committed and reserved in those rows, and queued for
+    ''' despatch as the pick screens queue it; its ID.
     ''' </summary>
     Private Function QueuePickedOrder(ParamArray aryPicks() As (dQty As Double, lBinID As Long)) As Long
         Dim typOrder As New cls_CustomerOrder With {.OrderNo = "CO1", .CustomerID = _lDebtorID, .PrincipalID = _lPrincipalID, .WarehouseID = _lWarehouseID,
@@ -66,6 +67,7 @@ Public Class WarehouseJobTests
                                             .CustomerOrderID = typOrder.ID, .CustomerOrderLineID = typOrder.CustomerOrderLines(iLine).ID, .ProductID = _lProductID,
                                             .ProdWHBatchBinID = CLng(Scalar("SELECT [ID] FROM [WMS_ProdWHBatchBin] WHERE [BinLocationID] = @BinID", New Hashtable From {{"@BinID", If(typPick.lBinID = 0, _lBinID, typPick.lBinID)}})),
                                             .QtyOrdered = CDec(typPick.dQty), .SOHQtyOrdered = CDec(typPick.dQty), .QtyPicked = typPick.dQty, .QtyShipped = CDec(typPick.dQty), .SOHQtyShipped = CDec(typPick.dQty), .PickedFlag = YesNoType.Yes}).ToList, gtypConnection))
+                                        Assert.True(gtypConnection.dbcConnector.ExecTransaction(DBStructure.clsCustomerOrderLine.GetSQL_ReApplyCommittments(typOrder.ID, gtypConnection, True, False, 0)), Why())
                                     End Sub)
         With gtypConnection.dbcConnector
             Assert.True(.ExecSQL("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [UserID]) VALUES (@Type, @OrderID, @Action, GETDATE(), @UserID)",
@@ -147,6 +149,11 @@ Public Class WarehouseJobTests
         Return CDec(Scalar("SELECT ISNULL(SUM([SOHQty]), 0) FROM [WMS_ProdWHBatchBin] WHERE [BinLocationID] = @BinID", New Hashtable From {{"@BinID", lBinID}}))
     End Function
 
+    ''' <summary>The stock of the bin reserved for orders.</summary>
+    Private Shared Function Reserved(ByVal lBinID As Long) As Decimal
+        Return CDec(Scalar("SELECT ISNULL(SUM([ReservedQty]), 0) FROM [WMS_ProdWHBatchBin] WHERE [BinLocationID] = @BinID", New Hashtable From {{"@BinID", lBinID}}))
+    End Function
+
     <Fact>
     Public Sub AStockOrderOfTwoLinesIsSavedAndListed()
         ' The header as the stock order screen starts it, then the order saved with its two lines.
@@ -225,9 +232,12 @@ Public Class WarehouseJobTests
 
         ' Five from the first bin, three from the second, no pick moving the stock to a despatch bin.
         QueuePickedOrder((5, 0), (3, lBin2))
+        Assert.Equal({5D, 3D}, {Reserved(_lBinID), Reserved(lBin2)})
         DBStructure.clsServerQueue.ProcessQueue(gtypConnection, Nothing, True)
         Assert.Equal(0L, CLng(Scalar("SELECT COUNT(*) FROM [ServerQueue]")))
         Assert.Equal({1D, 1D}, {BinStock(_lBinID), BinStock(lBin2)})
+        ' Despatched, the stock is no longer reserved or committed for the order.
+        Assert.Equal({0D, 0D, 0D}, {Reserved(_lBinID), Reserved(lBin2), CDec(Scalar("SELECT SUM([CommittedQty]) FROM [WMS_ProdWHBatch]"))})
         Assert.Equal("", gchlHandler.GetMessageHistory())
     End Sub
 
@@ -256,7 +266,7 @@ Public Class WarehouseJobTests
                 Assert.Equal(0L, CLng(Scalar("SELECT COUNT(*) FROM [ServerQueue]")))
             Next
         End With
-        Assert.Equal({1D, 1D, 0D}, {BinStock(_lBinID), BinStock(lBin2), BinStock(lDespatchBin)})
+        Assert.Equal({1D, 1D, 0D, 0D}, {BinStock(_lBinID), BinStock(lBin2), BinStock(lDespatchBin), Reserved(lDespatchBin)})
         Assert.Equal("", gchlHandler.GetMessageHistory())
     End Sub
 
