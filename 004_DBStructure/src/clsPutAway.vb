@@ -995,7 +995,7 @@ Public Class clsPutAway
     ''' </summary>
     Private Shared Sub ReduceStckToDocumentQty(ByVal dtsProducts As DataSet, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars)
         Try
-            If dtsProducts.Tables(0).Columns.Contains("DocumentQty") = False Or IsDBNull(dtsProducts.Tables(0).Rows(0).Item("DocumentQty")) = True Then
+            If dtsProducts.Tables(0).Columns.Contains("DocumentQty") = False OrElse IsDBNull(dtsProducts.Tables(0).Rows(0).Item("DocumentQty")) = True Then
                 Return
             End If
 

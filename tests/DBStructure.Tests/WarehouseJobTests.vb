@@ -303,12 +303,23 @@ Public Class WarehouseJobTests
         Assert.Equal({10D, 10D, 10D}, Stock())
     End Sub
 
-    <Fact>
-    Public Sub APutAwayOfTheReceiptBinIsFilledWithItsStockAndSuggestedBins()
+    ''' <summary>A put-away of the receipt bin, and one of a stock order whose fifteen were received into it.</summary>
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Public Sub APutAwayOfTheReceiptBinIsFilledWithItsStockAndSuggestedBins(ByVal bOfAStockOrder As Boolean)
         Assert.True(Adjust(15))
         Dim lBin2 As Long = NewBin("A-02")
-        Dim typPutAway As New cls_WMS_PutAway With {.PutAwayDate = Today, .WarehouseID = _lWarehouseID, .BinLocationID = _lBinID, .PrincipalID = _lPrincipalID, .SystemType = e_SystemType.WMS}
-        Assert.True(DBStructure.clsPutAway.PopulateSuggestedBins(typPutAway, gtypConnection), Why())
+        Dim lStockOrderID As Long = 0
+        If bOfAStockOrder Then
+            lStockOrderID = Insert("INSERT INTO [StockOrder] ([OrderNo], [PrincipalID], [WarehouseID]) VALUES ('SO1', @PrincipalID, @WarehouseID)", New Hashtable From {{"@PrincipalID", _lPrincipalID}, {"@WarehouseID", _lWarehouseID}})
+            Insert("INSERT INTO [StockOrderBatchDetail] ([StockOrderLineID], [BinLocationID], [SerialBatch], [SOHQtyReceived]) VALUES (@Line, @BinID, '', 15)",
+                   New Hashtable From {{"@BinID", _lBinID}, {"@Line", Insert("INSERT INTO [StockOrderLine] ([StockOrderID], [ProductID]) VALUES (@ID, @ProductID)", New Hashtable From {{"@ID", lStockOrderID}, {"@ProductID", _lProductID}})}})
+        End If
+        Dim typPutAway As New cls_WMS_PutAway With {.PutAwayDate = Today, .WarehouseID = _lWarehouseID, .BinLocationID = _lBinID, .PrincipalID = _lPrincipalID, .SystemType = e_SystemType.WMS, .StockOrderID = lStockOrderID}
+        Dim bSuggested As Boolean = DBStructure.clsPutAway.PopulateSuggestedBins(typPutAway, gtypConnection)
+        Dim sMessages As String = Why()
+        Assert.True(bSuggested AndAlso sMessages.Trim = "", sMessages)
         Assert.Equal("BOLT:15", String.Join(";", typPutAway.Lines.Select(Function(typLine) CStr(Scalar("SELECT [Code] FROM [Product] WHERE [ID] = @ID", New Hashtable From {{"@ID", typLine.ProductID}})) & ":" & typLine.StockQty)))
         ' All of it to the other bin, the only one it can go to.
         Assert.Equal(lBin2 & ":15", String.Join(";", typPutAway.BatchBins.Select(Function(typBin) typBin.BinLocationID & ":" & typBin.PickedQty)))
