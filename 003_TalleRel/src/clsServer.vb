@@ -1295,14 +1295,14 @@ Public Class clsServer
     Private Shared Sub RePriceSalesorder(lSalesOrderID As Long, typConnection As IConnectionVars)
         Try
             Dim typSalesOrder As cls_SalesOrder = DBStructure.clsSalesOrder.GetSalesOrderDetail(lSalesOrderID, typConnection)
-            Dim blnNoneShipped As Boolean
+            ' blnNoneShipped is True when any line has a non-zero QtyShipped: the order is then
+            ' priced for what was picked (shipped). Only when no line has shipped is it priced for
+            ' what was ordered, the SALES_ORDER_PHYSICAL_STATUS parameter ID 2 applied and
+            ' BulkPickSlipID set to 0. For example, quantities 0 and 0 cause the reset, while 0 and
+            ' 3 leave the order as is.
+            Dim blnNoneShipped As Boolean = typSalesOrder.SalesOrderLines.Any(Function(typLine) typLine.QtyShipped <> 0)
             For Each typSolLines As cls_SalesOrderLine In typSalesOrder.SalesOrderLines
-                DBStructure.clsSalesOrder.CalculateOrderLine(typSolLines, False, typConnection)
-                ' blnNoneShipped becomes True as soon as any line has a non-zero QtyShipped.
-                ' Only when no line has shipped is the SALES_ORDER_PHYSICAL_STATUS parameter
-                ' ID 2 applied and BulkPickSlipID set to 0. For example, quantities 0 and 0
-                ' cause the reset, while 0 and 3 leave the order as is.
-                If typSolLines.QtyShipped <> 0 Then blnNoneShipped = True
+                DBStructure.clsSalesOrder.CalculateOrderLine(typSolLines, blnNoneShipped, typConnection)
             Next
             DBStructure.clsSalesOrder.CalculateTotals(typSalesOrder, typConnection)
             If Not blnNoneShipped Then

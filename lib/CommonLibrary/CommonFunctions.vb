@@ -41,9 +41,13 @@ Public Class CommonFunctions
         Return decValue
     End Function
 
-    ''' <summary>Rounds half away from zero, as amounts are rounded on paper.</summary>
+    ''' <summary>
+    ''' Rounds half away from zero, as amounts are rounded on paper; a negative iDecimals leaves the
+    ''' value unrounded, as GetValue does.
+    ''' </summary>
     Public Function RoundNumber(ByVal decValue As Decimal, Optional ByVal iDecimals As Integer = 2) As Decimal
-        Return Math.Round(decValue, Math.Max(0, Math.Min(iDecimals, 28)), MidpointRounding.AwayFromZero)
+        If iDecimals < 0 Then Return decValue
+        Return Math.Round(decValue, Math.Min(iDecimals, 28), MidpointRounding.AwayFromZero)
     End Function
 
     ''' <summary>

@@ -391,7 +391,7 @@ Public Class TransportQueueTests
 
     <Fact>
     Public Sub ServerQueue_RepricesASalesOrderShortPickedOnItsBulkSlip()
-        ' Ten in bin A-01; a sales order of five at 2.00 each (not yet priced) on a slip whose pick job is out.
+        ' Ten in bin A-01; a sales order of eight at 2.50 each (not yet priced) on a slip whose pick job is out.
         With Connection.dbcConnector
             Assert.True(.ExecSQL("INSERT INTO [WMS_Principal] ([CustomerID]) VALUES (0)"))
             Dim lPrincipalID As Long = .Identity
@@ -413,19 +413,19 @@ Public Class TransportQueueTests
             Assert.True(.ExecSQL("INSERT INTO [SalesOrder] ([OrderNo], [OperationalStatusID], [BulkPickSlipID]) VALUES ('QSO1', @Status, @Slip)", htValues))
             Dim lOrderID As Long = .Identity
             htValues("@Order") = lOrderID
-            Assert.True(.ExecSQL("INSERT INTO [SalesOrderLine] ([SalesOrderID], [ProductID], [WarehouseID], [QtyOrdered], [SOHQtyOrdered], [UnitPrice]) VALUES (@Order, @Product, @Warehouse, 5, 5, 2)", htValues))
+            Assert.True(.ExecSQL("INSERT INTO [SalesOrderLine] ([SalesOrderID], [ProductID], [WarehouseID], [QtyOrdered], [SOHQtyOrdered], [UnitPrice]) VALUES (@Order, @Product, @Warehouse, 8, 8, 2.5)", htValues))
             Assert.True(clsSalesOrderLine.ReApplyCommittments(lOrderID, lPickJob, Connection))
 
-            ' The handheld picked three of the five, short, and the server's queue applies the pick, then prices the order again.
+            ' The handheld picked five of the eight, short, and the server's queue applies the pick, then prices the order for what was picked.
             Assert.True(.ExecSQL("INSERT INTO [ServerSalesOrderBulkPick] ([BulkPickSlipID], [Notes], [DispatchBinID], [ShortPickFlag]) VALUES (@Slip, '', 0, 1)", htValues))
             Assert.True(.ExecSQL("INSERT INTO [ServerSalesOrderBulkPickBatches] ([BulkPickSlipID], [ProductID], [SerialBatch], [GradeID], [QtyShipped], [QtyPicked], [PickedFlag], [ProductUOMID], [PackageID], [BinLocationID]) " &
-                                 "VALUES (@Slip, @Product, '', 0, 3, 3, 1, 0, 0, @Bin)", htValues))
+                                 "VALUES (@Slip, @Product, '', 0, 5, 5, 1, 0, 0, @Bin)", htValues))
             Assert.True(.ExecSQL("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [UserID]) VALUES (@Type, @Slip, @Action, GETDATE(), 1)", htValues))
 
             Assert.True(New clsServer().ProcessTalleRelTasks())
 
             Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount("SELECT * FROM [ServerQueue]") = 0))
-            Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount("SELECT * FROM [SalesOrderLine] WHERE [QtyShipped] = 3 AND [LineExtension] = 10 AND [SalesOrderID] = @Order", New Hashtable From {{"@Order", lOrderID}}) = 1))
+            Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount("SELECT * FROM [SalesOrderLine] WHERE [QtyShipped] = 5 AND [LineExtension] = 12.5 AND [SalesOrderID] = @Order", New Hashtable From {{"@Order", lOrderID}}) = 1))
         End With
     End Sub
 End Class
