@@ -52,7 +52,8 @@ Public Class WarehouseJobTests
 
     ''' <summary>
     ''' A customer order of a line per pick (dQty from the stock row of a bin, the first bin's by default),
-    ''' saved as the cross-dock order is and queued for despatch as the pick screens queue it; its ID.
+    ''' saved as the cross-dock order is, its stock committed and reserved in those rows, and queued for
+    ''' despatch as the pick screens queue it; its ID.
     ''' </summary>
     Private Function QueuePickedOrder(ParamArray aryPicks() As (dQty As Double, lBinID As Long)) As Long
         Dim typOrder As New cls_CustomerOrder With {.OrderNo = "CO1", .CustomerID = _lDebtorID, .PrincipalID = _lPrincipalID, .WarehouseID = _lWarehouseID,
@@ -66,6 +67,7 @@ Public Class WarehouseJobTests
                                             .CustomerOrderID = typOrder.ID, .CustomerOrderLineID = typOrder.CustomerOrderLines(iLine).ID, .ProductID = _lProductID,
                                             .ProdWHBatchBinID = CLng(Scalar("SELECT [ID] FROM [WMS_ProdWHBatchBin] WHERE [BinLocationID] = @BinID", New Hashtable From {{"@BinID", If(typPick.lBinID = 0, _lBinID, typPick.lBinID)}})),
                                             .QtyOrdered = CDec(typPick.dQty), .SOHQtyOrdered = CDec(typPick.dQty), .QtyPicked = typPick.dQty, .QtyShipped = CDec(typPick.dQty), .SOHQtyShipped = CDec(typPick.dQty), .PickedFlag = YesNoType.Yes}).ToList, gtypConnection))
+                                        Assert.True(gtypConnection.dbcConnector.ExecTransaction(DBStructure.clsCustomerOrderLine.GetSQL_ReApplyCommittments(typOrder.ID, gtypConnection, True, False, 0)), Why())
                                     End Sub)
         With gtypConnection.dbcConnector
             Assert.True(.ExecSQL("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [UserID]) VALUES (@Type, @OrderID, @Action, GETDATE(), @UserID)",
@@ -147,6 +149,11 @@ Public Class WarehouseJobTests
         Return CDec(Scalar("SELECT ISNULL(SUM([SOHQty]), 0) FROM [WMS_ProdWHBatchBin] WHERE [BinLocationID] = @BinID", New Hashtable From {{"@BinID", lBinID}}))
     End Function
 
+    ''' <summary>The stock of the bin reserved for orders.</summary>
+    Private Shared Function Reserved(ByVal lBinID As Long) As Decimal
+        Return CDec(Scalar("SELECT ISNULL(SUM([ReservedQty]), 0) FROM [WMS_ProdWHBatchBin] WHERE [BinLocationID] = @BinID", New Hashtable From {{"@BinID", lBinID}}))
+    End Function
+
     <Fact>
     Public Sub AStockOrderOfTwoLinesIsSavedAndListed()
         ' The header as the stock order screen starts it, then the order saved with its two lines.
@@ -225,9 +232,12 @@ Public Class WarehouseJobTests
 
         ' Five from the first bin, three from the second, no pick moving the stock to a despatch bin.
         QueuePickedOrder((5, 0), (3, lBin2))
+        Assert.Equal({5D, 3D}, {Reserved(_lBinID), Reserved(lBin2)})
         DBStructure.clsServerQueue.ProcessQueue(gtypConnection, Nothing, True)
         Assert.Equal(0L, CLng(Scalar("SELECT COUNT(*) FROM [ServerQueue]")))
         Assert.Equal({1D, 1D}, {BinStock(_lBinID), BinStock(lBin2)})
+        ' Despatched, the stock is no longer reserved or committed for the order.
+        Assert.Equal({0D, 0D, 0D}, {Reserved(_lBinID), Reserved(lBin2), CDec(Scalar("SELECT SUM([CommittedQty]) FROM [WMS_ProdWHBatch]"))})
         Assert.Equal("", gchlHandler.GetMessageHistory())
     End Sub
 
@@ -256,7 +266,7 @@ Public Class WarehouseJobTests
                 Assert.Equal(0L, CLng(Scalar("SELECT COUNT(*) FROM [ServerQueue]")))
             Next
         End With
-        Assert.Equal({1D, 1D, 0D}, {BinStock(_lBinID), BinStock(lBin2), BinStock(lDespatchBin)})
+        Assert.Equal({1D, 1D, 0D, 0D}, {BinStock(_lBinID), BinStock(lBin2), BinStock(lDespatchBin), Reserved(lDespatchBin)})
         Assert.Equal("", gchlHandler.GetMessageHistory())
     End Sub
 
@@ -293,12 +303,23 @@ Public Class WarehouseJobTests
         Assert.Equal({10D, 10D, 10D}, Stock())
     End Sub
 
-    <Fact>
-    Public Sub APutAwayOfTheReceiptBinIsFilledWithItsStockAndSuggestedBins()
+    ''' <summary>A put-away of the receipt bin, and one of a stock order whose fifteen were received into it.</summary>
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Public Sub APutAwayOfTheReceiptBinIsFilledWithItsStockAndSuggestedBins(ByVal bOfAStockOrder As Boolean)
         Assert.True(Adjust(15))
         Dim lBin2 As Long = NewBin("A-02")
-        Dim typPutAway As New cls_WMS_PutAway With {.PutAwayDate = Today, .WarehouseID = _lWarehouseID, .BinLocationID = _lBinID, .PrincipalID = _lPrincipalID, .SystemType = e_SystemType.WMS}
-        Assert.True(DBStructure.clsPutAway.PopulateSuggestedBins(typPutAway, gtypConnection), Why())
+        Dim lStockOrderID As Long = 0
+        If bOfAStockOrder Then
+            lStockOrderID = Insert("INSERT INTO [StockOrder] ([OrderNo], [PrincipalID], [WarehouseID]) VALUES ('SO1', @PrincipalID, @WarehouseID)", New Hashtable From {{"@PrincipalID", _lPrincipalID}, {"@WarehouseID", _lWarehouseID}})
+            Insert("INSERT INTO [StockOrderBatchDetail] ([StockOrderLineID], [BinLocationID], [SerialBatch], [SOHQtyReceived]) VALUES (@Line, @BinID, '', 15)",
+                   New Hashtable From {{"@BinID", _lBinID}, {"@Line", Insert("INSERT INTO [StockOrderLine] ([StockOrderID], [ProductID]) VALUES (@ID, @ProductID)", New Hashtable From {{"@ID", lStockOrderID}, {"@ProductID", _lProductID}})}})
+        End If
+        Dim typPutAway As New cls_WMS_PutAway With {.PutAwayDate = Today, .WarehouseID = _lWarehouseID, .BinLocationID = _lBinID, .PrincipalID = _lPrincipalID, .SystemType = e_SystemType.WMS, .StockOrderID = lStockOrderID}
+        Dim bSuggested As Boolean = DBStructure.clsPutAway.PopulateSuggestedBins(typPutAway, gtypConnection)
+        Dim sMessages As String = Why()
+        Assert.True(bSuggested AndAlso sMessages.Trim = "", sMessages)
         Assert.Equal("BOLT:15", String.Join(";", typPutAway.Lines.Select(Function(typLine) CStr(Scalar("SELECT [Code] FROM [Product] WHERE [ID] = @ID", New Hashtable From {{"@ID", typLine.ProductID}})) & ":" & typLine.StockQty)))
         ' All of it to the other bin, the only one it can go to.
         Assert.Equal(lBin2 & ":15", String.Join(";", typPutAway.BatchBins.Select(Function(typBin) typBin.BinLocationID & ":" & typBin.PickedQty)))
