@@ -170,7 +170,9 @@ Partial Public Class clsNewPricingCodeVariables : Implements INewPricingCodeVari
                         typColumnInfo.GeneralType = enumGeneralFieldType.TextDescription2
                         typColumnInfo.GridCaption = GetSQL_TableColumnGridCaption(typTable.TableEnumParamClass.TextField2, strTableDesc & " Desc" & strOccurenceSuffix)
                         typColumnInfo.ColumnName = GetSQL_TableColumnInternalName(strTableName & "_Desc" & strOccurenceSuffix)
-                        typColumnInfo.ColumnSQL = " ISNULL(" & typTable.SQLMLTableAlias & ".LongDescription, " & typTable.SQLTableAlias & ".LongDescription) AS " & typColumnInfo.ColumnName
+                        ' A unit of measure is joined as its [Param] row, which names it in Description.
+                        Dim sDescColumn As String = If(typTable.TableTypeEnum = enumPricingTableType.UnitOfMeasure, ".Description", ".LongDescription")
+                        typColumnInfo.ColumnSQL = " ISNULL(" & typTable.SQLMLTableAlias & sDescColumn & ", " & typTable.SQLTableAlias & sDescColumn & ") AS " & typColumnInfo.ColumnName
                         typColumnInfo.SetGridColInfo(100, HorizontalAlignment.Near, enumFieldType._SearchCode)
                         lstColumnList.Add(typColumnInfo)
                     End If

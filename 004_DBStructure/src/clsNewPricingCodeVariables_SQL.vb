@@ -403,7 +403,8 @@ Partial Public Class clsNewPricingCodeVariables
                           enumPricingTableType.PO_Task_LIST,
                           enumPricingTableType.TaxCode,
                           enumPricingTableType.PackageType,
-                          enumPricingTableType.ServiceLevel
+                          enumPricingTableType.ServiceLevel,
+                          enumPricingTableType.ProductGroup, enumPricingTableType.UnitOfMeasure
                     sResult &= GetSQL_ParamJoin(typTable.TableParamClass.TextField2, sAlias, sMLAlias, sPHFieldName)
 
 

@@ -195,6 +195,35 @@ Public Class PricingTests
     End Sub
 
     <Fact>
+    Public Sub PricingListing_ListsACardWithAProductGroupSlot_AsStandardAndForACustomer()
+        Dim lCodeID As Long = AddPriceCard()
+        Dim lGroupID As Long = Exec("INSERT INTO [Param] ([Param], [Code], [Description]) VALUES ('PRODUCT_GROUP', 'OIL', 'Oils')")
+        Exec("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField2]) SELECT 'PRICING_TABLE', 'GROUP', 'Product group', [ID], 'PRODUCT_GROUP' FROM [Param] WHERE [Param] = 'PRICING_TABLE_TYPE_ENUM' AND [Code] = '21'")
+        Dim lDealID As Long = Exec("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [FlagField3], [TextField3]) SELECT 'PRICING_CODE', 'GROUP_DEAL', 'Group deals', C.[ID], G.[ID], 1, '0' FROM [Param] AS C, [Param] AS G " &
+                                   "WHERE C.[Param] = 'PRICING_TABLE' AND C.[Code] = 'CUSTOMER' AND G.[Param] = 'PRICING_TABLE' AND G.[Code] = 'GROUP'")
+        Exec("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [NumField3]) SELECT 'PRICING_CODE_TABLE_FEATURES', 'GROUP_DEAL_CUSTOMER', 'Standard deals', @Code, [ID], 1 FROM [Param] WHERE [Param] = 'PRICING_TABLE' AND [Code] = 'CUSTOMER'",
+             New Hashtable From {{"@Code", lDealID}})
+        EnterPrice(lCodeID, "", 1D, 3D)
+        For Each sCustomer As String In {"", "CUST1"}
+            Dim frmPricing As DBStructure.frmPricing = Open(Of DBStructure.frmPricing)("mnupricing_entry")
+            Box(frmPricing, "txtPricingCode").PopulateDetails(lDealID)
+            If sCustomer <> "" Then Box(frmPricing, "txtPricingTable_1").PopulateDetails(IDOf("Debtor", "DebtorNo", sCustomer))
+            Box(frmPricing, "txtPricingTable_2").PopulateDetails(lGroupID)
+            Ctl(Of Control)(frmPricing, "txtFixedValue").Text = If(sCustomer = "", "5", "4.5")
+            Assert.Contains("The record has been saved.", Click(frmPricing, "btnSave"))
+            frmPricing.Close()
+        Next
+
+        Dim frmListing As DBStructure.frmPricing_Listing = Open(Of DBStructure.frmPricing_Listing)("mnupricing_listing")
+        Assert.Equal({"GROUP_DEAL|Group deals", "PRODUCT_PRICE|Product prices"}, Shown(frmListing, "grdPricingCode"))
+        Assert.Equal({"(non specific)|(non specific)|OIL|Oils|0.00|0.00|No maximum|5.00", "CUST1|First customer|OIL|Oils|0.00|0.00|No maximum|4.50"}, Shown(frmListing, "grdTables"))
+        Ctl(Of LANTAVIA_DX_Controls.LANTAVIA_DX_RadioButton)(frmListing, "rdoCustomer").Checked = True
+        Box(frmListing, "txtPricingRef").PopulateDetails(IDOf("Debtor", "DebtorNo", "CUST1"))
+        Assert.Equal({"OIL|Oils|0.00|0.00|No maximum|5.00", "OIL|Oils|0.00|0.00|No maximum|4.50"}, Shown(frmListing, "grdTables"))
+        Assert.Equal("", gchlHandler.GetMessageHistory())
+    End Sub
+
+    <Fact>
     Public Sub PromotionPrice_SavesAPromotionForAProductAndACustomer_AndOneForTheirGroups()
         Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [Debtor] ([DebtorNo], [DebtorName]) VALUES ('CUST1', 'First customer')"))
         Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [Product] ([Code], [LongDescription]) VALUES ('PROD1', 'First product')"))
