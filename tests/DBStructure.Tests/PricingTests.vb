@@ -410,13 +410,14 @@ Public Class PricingTests
         Click(frmAgain, "btnListProducts")
         Assert.Equal({"PROD1|First product||EA|" & Today.ToString("dd/MM/yyyy") & "|0.000000|0.000000|9.950000|8.500000"}, Shown(frmAgain, "grdPriceLevel"))
 
-        ' The listing of one product's unit shows its price at each level.
+        ' The listing of one product's unit shows its price at each level, and with SHOW_PRICES_INCLUDING_GST Yes, with the default tax (GST 10%).
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("UPDATE [ClientPreferences] SET [DefaultID] = @Yes WHERE [FieldName] = 'SHOW_PRICES_INCLUDING_GST'", New Hashtable From {{"@Yes", YesNoID(YesNoType.Yes)}}))
         Dim frmListing As DBStructure.frmProductPriceLevelsListing = Open(Of DBStructure.frmProductPriceLevelsListing)("mnuproductpricelevels_listing", Sub(frm)
                                                                                                                                                    frm.ProductID = IDOf("Product", "Code", "PROD1")
                                                                                                                                                    frm.UOMID = lUnitID
                                                                                                                                                    frm.EffectiveDate = Now
                                                                                                                                                End Sub)
-        Assert.Equal({"RETAIL|Retail|9.95|" & Today.ToString("dd/MM/yyyy"), "TRADE|Trade|8.50|" & Today.ToString("dd/MM/yyyy")}, Shown(frmListing, "dgListing"))
+        Assert.Equal({"RETAIL|Retail|9.95|10.945|" & Today.ToString("dd/MM/yyyy"), "TRADE|Trade|8.50|9.35|" & Today.ToString("dd/MM/yyyy")}, Shown(frmListing, "dgListing"))
     End Sub
 
 End Class
