@@ -49,6 +49,44 @@ Namespace DevExpress.XtraGrid
             If EnterMovesToNextColumn(e.KeyData) Then Return ProcessTabKey(Keys.Tab)
             Return MyBase.ProcessDataGridViewKey(e)
         End Function
+        ''' <summary>
+        ''' Going to another row of a view sorted by its data source, from a row with a typed value (ColumnView's
+        ''' Grid_CellValidating holds it as the row's pending edit): that row takes its sorted place first, and the row
+        ''' gone to is found again among the rows as they then stand.
+        ''' </summary>
+        Protected Overrides Function SetCurrentCellAddressCore(columnIndex As Integer, rowIndex As Integer, setAnchorCellAddress As Boolean, validateCurrentCell As Boolean, throughMouseClick As Boolean) As Boolean
+            _iMoving += 1
+            Try
+                Return MoveToCell(columnIndex, rowIndex, setAnchorCellAddress, validateCurrentCell, throughMouseClick)
+            Finally
+                _iMoving -= 1
+            End Try
+        End Function
+        Private _iMoving As Integer
+        ''' <summary>True while the grid goes to another cell.</summary>
+        Friend ReadOnly Property Moving As Boolean
+            Get
+                Return _iMoving > 0
+            End Get
+        End Property
+        Private Function MoveToCell(columnIndex As Integer, rowIndex As Integer, setAnchorCellAddress As Boolean, validateCurrentCell As Boolean, throughMouseClick As Boolean) As Boolean
+            Dim dtvRows = TryCast(Owner?.GetList(), DataView)
+            If dtvRows IsNot Nothing AndAlso dtvRows.Sort <> "" AndAlso CurrentCell IsNot Nothing AndAlso rowIndex >= 0 AndAlso rowIndex < dtvRows.Count AndAlso
+               CurrentCell.RowIndex >= 0 AndAlso CurrentCell.RowIndex < dtvRows.Count AndAlso rowIndex <> CurrentCell.RowIndex Then
+                Dim drvLeft = dtvRows(CurrentCell.RowIndex), drwTarget = dtvRows(rowIndex).Row
+                If Not EndEdit() Then Return False
+                If drvLeft.IsEdit Then
+                    drvLeft.EndEdit()
+                    rowIndex = Enumerable.Range(0, dtvRows.Count).First(Function(i) dtvRows(i).Row Is drwTarget)
+                    ' The caller selects the cell at the index it asked for: the cell gone to is selected once it is done.
+                    BeginInvoke(New Action(Sub()
+                                               ClearSelection()
+                                               If CurrentCell IsNot Nothing Then CurrentCell.Selected = True
+                                           End Sub))
+                End If
+            End If
+            Return MyBase.SetCurrentCellAddressCore(columnIndex, rowIndex, setAnchorCellAddress, validateCurrentCell, throughMouseClick)
+        End Function
         ''' <summary>With OptionsNavigation.EnterMoveNextColumn, Enter goes to the next cell as Tab does.</summary>
         Private Function EnterMovesToNextColumn(ByVal keyData As Keys) As Boolean
             Dim gv = TryCast(Owner?.MainView, DevExpress.XtraGrid.Views.Grid.GridView)

@@ -610,6 +610,7 @@ Namespace DevExpress.XtraGrid.Views.Base
             AddHandler g.Sorted, AddressOf Grid_Sorted
             AddHandler g.DataBindingComplete, AddressOf Grid_DataBindingComplete
             AddHandler g.CellParsing, AddressOf Grid_CellParsing
+            AddHandler g.CellValidating, AddressOf Grid_CellValidating
             AddHandler g.CellContentClick, AddressOf Grid_CellContentClick
             BuildGridColumns()
         End Sub
@@ -627,6 +628,7 @@ Namespace DevExpress.XtraGrid.Views.Base
                 RemoveHandler g.Sorted, AddressOf Grid_Sorted
                 RemoveHandler g.DataBindingComplete, AddressOf Grid_DataBindingComplete
                 RemoveHandler g.CellParsing, AddressOf Grid_CellParsing
+                RemoveHandler g.CellValidating, AddressOf Grid_CellValidating
                 RemoveHandler g.CellContentClick, AddressOf Grid_CellContentClick
             End If
             MyBase.Detach()
@@ -1013,6 +1015,30 @@ Namespace DevExpress.XtraGrid.Views.Base
             End If
         End Sub
 
+        ''' <summary>
+        ''' A value typed into a row of a view sorted by its data source goes in as the row's pending edit, and the row
+        ''' takes its sorted place once the grid is done with the cell (Grid_CellEndEdit): a row moved under the grid's own
+        ''' commit has the grid rebuild its rows while it still works on them (the value went into each row that came under the cell).
+        ''' </summary>
+        Private Sub Grid_CellValidating(sender As Object, e As DataGridViewCellValidatingEventArgs)
+            Dim drv = TryCast(GetRow(e.RowIndex), DataRowView)
+            If drv Is Nothing OrElse drv.IsEdit OrElse drv.DataView.Sort = "" Then Exit Sub
+            drv.BeginEdit()
+            _drvPending = drv
+        End Sub
+        Private _drvPending As DataRowView
+
+        Private Sub EndPendingRow()
+            Dim drv = _drvPending, g = InnerGrid
+            _drvPending = Nothing
+            If drv Is Nothing OrElse Not drv.IsEdit OrElse g Is Nothing Then Exit Sub
+            ' The cell the grid went on to is left first: its editor belongs to the rows as they stand now.
+            If g.IsCurrentCellInEditMode Then
+                If g.IsCurrentCellDirty Then g.EndEdit() Else g.CancelEdit()
+            End If
+            drv.EndEdit()
+        End Sub
+
         Private Sub Grid_CellValueChanged(sender As Object, e As DataGridViewCellEventArgs)
             If _syncing > 0 OrElse e.RowIndex < 0 OrElse Not _inEdit Then Exit Sub
             Dim col = ColumnOfGridColumn(e.ColumnIndex)
@@ -1070,6 +1096,10 @@ Namespace DevExpress.XtraGrid.Views.Base
 
         Private Sub Grid_CellEndEdit(sender As Object, e As DataGridViewCellEventArgs)
             _inEdit = False
+            ' While the grid goes to another cell, the row moves once it is there.
+            If _drvPending IsNot Nothing Then
+                If CType(InnerGrid, DevExpress.XtraGrid.InnerGrid).Moving Then InnerGrid.BeginInvoke(New Action(AddressOf EndPendingRow)) Else EndPendingRow()
+            End If
         End Sub
 
         Private Sub Grid_Sorted(sender As Object, e As EventArgs)

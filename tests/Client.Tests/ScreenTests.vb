@@ -160,6 +160,29 @@ Public Class ScreenTests
         Assert.Equal("Clerks", Ctl(Of Control)(frmGroup, "txtDescription").Text)
     End Sub
 
+    <Fact>
+    Public Sub PricingMethodPriority_PrioritiesCorrectedAfterARefusedSave_MoveTheirRowsAlone_AndAreSaved()
+        Dim frmPriority As DBStructure.frmPricingMethodPriority = Open(Of DBStructure.frmPricingMethodPriority)("mnupricingmethodpriority_edit")
+        Dim lstSeeded As List(Of String) = Shown(frmPriority, "grdPricingMethodPriority")
+        Type(frmPriority, "grdPricingMethodPriority", 2, "Priority", "25")
+        WithBoxClosed(Sub() Ctl(Of Button)(frmPriority, "btnSave").PerformClick())
+        ' The refusal left the rows sorted by priority: the customer price is last. The special price goes after it (Enter).
+        Dim dgvPriority As DataGridView = Cells(frmPriority, "grdPricingMethodPriority")
+        dgvPriority.CurrentCell = dgvPriority.Rows(2).Cells(2)
+        dgvPriority.EditingControl.Text = "30"
+        dgvPriority.NotifyCurrentCellDirty(True)
+        GetType(DataGridView).GetMethod("ProcessDialogKey", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(dgvPriority, {Keys.Enter})
+        Application.DoEvents()
+        Assert.Equal({"CUSTOMER_PRICE|Customer price|25", "SPECIAL_PRICE|Special price|30"}, Shown(frmPriority, "grdPricingMethodPriority").Skip(17))
+        ' Both typed back, each row moves alone.
+        Type(frmPriority, "grdPricingMethodPriority", 17, "Priority", "3")
+        Type(frmPriority, "grdPricingMethodPriority", 18, "Priority", "4")
+        Assert.Equal(lstSeeded, Shown(frmPriority, "grdPricingMethodPriority"))
+        Ctl(Of Button)(frmPriority, "btnSave").PerformClick()
+        Assert.Contains("The record has been saved.", gchlHandler.GetMessageHistory())
+        Assert.Equal(lstSeeded, Shown(Open(Of DBStructure.frmPricingMethodPriority)("mnupricingmethodpriority_edit"), "grdPricingMethodPriority"))
+    End Sub
+
     ''' <summary>A pricing code CUSTRATE keyed by a customer table, as a set-up puts them in; the IDs of the table and the code.</summary>
     Private Shared Function AddCustomerRateCode() As (TableID As Long, CodeID As Long)
         Dim lEnumID As Long = Exec("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', @Enum, 'Customer', @Enum, 'Customer')",
