@@ -6777,6 +6777,7 @@ INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('SUBCO
 -- The folders the server's photo queues save handheld photos to (DirectoryConfig.DirectoryTypeID;
 -- eDirectoryType in NumField1); the folder itself is set up on the server's machine.
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DIRECTORY_TYPE', 'CONSIGNMENT_PHOTO', 'Consignment photos', 15)
+INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DIRECTORY_TYPE', 'STOCKORDER_PHOTO', 'Stock order photos', 17)
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('DIRECTORY_TYPE', 'EVENTSCANNING_PHOTO', 'Event scanning photos', 19)
 -- The results of a receiver's pre-delivery confirmation that a run checks (enumResult).
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('PREDELIVERY_CONFIRM_RESULT', '100', 'Complete', 100)

@@ -30,15 +30,15 @@ Public Class clsStockOrderPhotos
 
             dtsDataset = typConnection.dbcConnector.GetDataSet(sSQL)
 
-            ' True is the branch that reads rows. NoError adds nothing, so the list stays
-            ' empty. False reports the exception stored on the connector.
+            ' False (rows found) reads the rows. True (no rows) adds nothing, so the list stays
+            ' empty. Error reports the exception stored on the connector.
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
-                Case TrueFalseErrorType.NoError
                 Case TrueFalseErrorType.True
+                Case TrueFalseErrorType.False
 
                     GetStockOrderPhotos = Populate_StockOrderPhotos(dtsDataset, typConnection)
 
-                Case TrueFalseErrorType.False
+                Case TrueFalseErrorType.Error
 
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
 
@@ -64,8 +64,8 @@ Public Class clsStockOrderPhotos
         Try
 
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
-                Case TrueFalseErrorType.NoError
                 Case TrueFalseErrorType.True
+                Case TrueFalseErrorType.False
                     For Each drRow As DataRow In dtsDataset.Tables(0).Rows
 
                         Dim typStockOrderPhoto As New cls_StockOrderPhoto
@@ -82,7 +82,7 @@ Public Class clsStockOrderPhotos
 
                     Next
 
-                Case TrueFalseErrorType.False
+                Case TrueFalseErrorType.Error
 
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
 
@@ -173,10 +173,10 @@ Public Class clsStockOrderPhotos
         With typConnection.dbcConnector
             Dim dtsData As DataSet = .GetDataSet(sSQL)
             Select Case .DatasetIsEmpty(dtsData)
-                Case TrueFalseErrorType.False
+                Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, .GetErrorException, MsgBoxStyle.Critical)
 
-                Case TrueFalseErrorType.True
+                Case TrueFalseErrorType.False
                     sPath = dtsData.Tables(0).Rows(0)("DirectoryPath").ToString()
 
                     ' Make sure the path ends with a single backslash
@@ -219,10 +219,10 @@ Public Class clsStockOrderPhotos
             dtsLocal = typConnection.dbcConnector.GetDataSet(sSQL)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsLocal)
                 ' No pending uploads.
-                Case TrueFalseErrorType.NoError
+                Case TrueFalseErrorType.True
                     bTransResult = True
 
-                Case TrueFalseErrorType.True
+                Case TrueFalseErrorType.False
                     Dim Picture As String = ""
                     For Each row As DataRow In dtsLocal.Tables(0).Rows
                         Picture = row("PDAUID")

@@ -76,8 +76,8 @@ Public Class WarehouseQueueTests
         Assert.True(dtEntry.Rows.Count = 0, String.Concat(dtEntry.Rows.Cast(Of DataRow).Select(Function(row) row("LastError").ToString)))
     End Sub
 
-    <Fact>
-    Public Sub AStockOrderOfTwoLinesIsReceivedThroughTheQueueAndPutAwayIntoTwoBins()
+    ''' <summary>A stock order of two lines saved on the client, and its receipt of both into the receipt bin on a handheld, for the server's queue.</summary>
+    Private Function ReceivedOnAHandheld() As cls_StockOrder
         ' Saved on the client: the order started by the database, then its two lines.
         Exec("EXEC InsertStockOrder @PrincipalID, @WarehouseID, 'Two lines', @UserID, '', ''", New Hashtable From {{"@PrincipalID", _lPrincipalID}, {"@WarehouseID", _lWarehouseID}, {"@UserID", Client.Mod_Start.gchlHandler.UserID}})
         Dim typOrder As cls_StockOrder = DBStructure.clsStockOrder.GetStockOrder(_typConnection.dbcConnector.Identity, _typConnection)
@@ -85,7 +85,7 @@ Public Class WarehouseQueueTests
                                     New cls_StockOrderLine With {.LineNumber = "2", .ProductID = _lProductID, .QtyOrdered = 5, .SOHQtyOrdered = 5}}
         Assert.True(DBStructure.clsStockOrder.UpdateStockOrder(typOrder, False, _typConnection, Nothing), Why())
 
-        ' Received on a handheld into the receipt bin, and the receipt applied by the server's queue.
+        ' Received on a handheld into the receipt bin.
         Exec("INSERT INTO [ServerStockOrderReceipt] ([StockOrderID], [PrincipalID], [WarehouseID], [IsNew], [Reference], [CustomerReference], [Instructions], [DeliveryDocketNo]) " &
              "VALUES (@ID, @PrincipalID, @WarehouseID, 0, 'Two lines', '', '', 'DD1')", New Hashtable From {{"@ID", typOrder.ID}, {"@PrincipalID", _lPrincipalID}, {"@WarehouseID", _lWarehouseID}})
         For Each typLine As cls_StockOrderLine In typOrder.StockOrderLines
@@ -93,6 +93,13 @@ Public Class WarehouseQueueTests
                  "VALUES (@ID, @LineID, @ProductID, '', @Qty, @Qty, @Qty, @BinID, 1)",
                  New Hashtable From {{"@ID", typOrder.ID}, {"@LineID", typLine.ID}, {"@ProductID", _lProductID}, {"@Qty", typLine.QtyOrdered}, {"@BinID", _lReceiptBinID}})
         Next
+        Return typOrder
+    End Function
+
+    <Fact>
+    Public Sub AStockOrderOfTwoLinesIsReceivedThroughTheQueueAndPutAwayIntoTwoBins()
+        ' The receipt applied by the server's queue.
+        Dim typOrder As cls_StockOrder = ReceivedOnAHandheld()
         Queue(eServerQueueReferenceType.Receipt, typOrder.ID, eServerQueueAction.Update)
         Assert.Equal(15D, BinStock(_lReceiptBinID))
         Assert.Equal(DBStructure.clsParamVar.GetID(_typConnection, "STOCK_ORDER_STATUS", 2), CLng(Scalar("SELECT [StatusID] FROM [StockOrder] WHERE [ID] = @ID", New Hashtable From {{"@ID", typOrder.ID}})))
@@ -106,6 +113,30 @@ Public Class WarehouseQueueTests
         typPutAway.BatchBins.Add(New cls_WMS_PutAwayBatchBin With {.ProductID = _lProductID, .PrincipalID = _lPrincipalID, .BinLocationID = _lBinIDs(1), .StockQty = 15, .PickedQty = 5})
         Assert.True(DBStructure.clsPutAway.InsertWMS_PutAway(typPutAway, True, _typConnection), Why())
         Assert.Equal({0D, 10D, 5D}, {BinStock(_lReceiptBinID), BinStock(_lBinIDs(0)), BinStock(_lBinIDs(1))})
+    End Sub
+
+    <Fact>
+    Public Sub APhotoTakenWithAStockOrderReceiptIsFiledInTheStockOrderPhotoFolderByTheQueue()
+        Dim typOrder As cls_StockOrder = ReceivedOnAHandheld()
+        Dim sFile As String = "SO-" & typOrder.ID & "-SOP" & _iWarehouse & ".jpeg"
+        For Each sOld As String In IO.Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*" & sFile, IO.SearchOption.AllDirectories)
+            IO.File.Delete(sOld)
+        Next
+        ' The folder set up on the server's machine, and a photo the handheld took with the receipt.
+        Exec("INSERT INTO [DirectoryConfig] ([DirectoryTypeID], [DirectoryPath]) SELECT [ID], @Folder FROM [Param] WHERE [Param] = 'DIRECTORY_TYPE' AND [Code] = 'STOCKORDER_PHOTO'",
+             New Hashtable From {{"@Folder", IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "STOCKORDER_PHOTO")}})
+        Dim stmPhoto As New IO.MemoryStream
+        Call New Drawing.Bitmap(3, 3).Save(stmPhoto, Drawing.Imaging.ImageFormat.Jpeg)
+        Dim htPhoto As New Hashtable From {{"@ID", typOrder.ID}, {"@LineID", typOrder.StockOrderLines(0).ID}, {"@PDAUID", "SOP" & _iWarehouse}, {"@Photo", stmPhoto.ToArray}}
+        Exec("INSERT INTO [ServerStockOrderPhoto] ([PDAUID], [StockOrderID], [StockOrderLineID], [PhotoData], [LastUserID]) VALUES (@PDAUID, @ID, @LineID, @Photo, 1)", htPhoto)
+
+        Queue(eServerQueueReferenceType.Receipt, typOrder.ID, eServerQueueAction.Update)
+
+        htPhoto.Add("@File", "%" & sFile)
+        Assert.Equal(1, ServerTests.RowCount("SELECT * FROM [StockOrderPhoto] WHERE [PDAUID] = @PDAUID AND [StockOrderID] = @ID AND [StockOrderLineID] = @LineID AND [FileName] LIKE @File", htPhoto))
+        Assert.Equal(0, ServerTests.RowCount("SELECT * FROM [ServerStockOrderPhoto] WHERE [StockOrderID] = @ID", htPhoto))
+        ' The image is written where the row says (GDI+ under Mono takes the code's backslash into the file's name).
+        Assert.NotEmpty(IO.Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*" & sFile, IO.SearchOption.AllDirectories))
     End Sub
 
     <Fact>
