@@ -1032,11 +1032,13 @@ Namespace DevExpress.XtraGrid.Views.Base
             Dim drv = _drvPending, g = InnerGrid
             _drvPending = Nothing
             If drv Is Nothing OrElse Not drv.IsEdit OrElse g Is Nothing Then Exit Sub
-            ' The cell the grid went on to is left first: its editor belongs to the rows as they stand now.
-            If g.IsCurrentCellInEditMode Then
+            ' The cell the grid went on to is left first and opened again: its editor belongs to the rows as they stand now.
+            Dim bEditing = g.IsCurrentCellInEditMode
+            If bEditing Then
                 If g.IsCurrentCellDirty Then g.EndEdit() Else g.CancelEdit()
             End If
             drv.EndEdit()
+            If bEditing Then g.BeginEdit(True)
         End Sub
 
         Private Sub Grid_CellValueChanged(sender As Object, e As DataGridViewCellEventArgs)

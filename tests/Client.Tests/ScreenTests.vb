@@ -183,6 +183,27 @@ Public Class ScreenTests
         Assert.Equal(lstSeeded, Shown(Open(Of DBStructure.frmPricingMethodPriority)("mnupricingmethodpriority_edit"), "grdPricingMethodPriority"))
     End Sub
 
+    <Fact>
+    Public Sub Rounding_NearestValueTypedAfterEnter_IsKept_AndSaved()
+        For iDigit As Integer = 0 To 9
+            Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [Rounding] ([Digit], [DirectionID]) SELECT @Digit, [ID] FROM [Param] WHERE [Param] = 'ROUNDING_DIRECTION' AND [Code] = 'Down'", New Hashtable From {{"@Digit", iDigit}}))
+        Next
+        Dim frmRounding As DBStructure.frmRounding = Open(Of DBStructure.frmRounding)("mnurounding")
+        Dim dgvRounding As DataGridView = Cells(frmRounding, "grdRounding")
+        dgvRounding.CurrentCell = dgvRounding.Rows(5).Cells(1)
+        ' The direction, Enter, the nearest value in the cell Enter went to, Enter.
+        For Each sText As String In {"Up", "10"}
+            dgvRounding.EditingControl.Text = sText
+            dgvRounding.NotifyCurrentCellDirty(True)
+            GetType(DataGridView).GetMethod("ProcessDialogKey", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(dgvRounding, {Keys.Enter})
+            Application.DoEvents()
+        Next
+        Assert.Equal("5|Up|10", Shown(frmRounding, "grdRounding")(5))
+        Ctl(Of Button)(frmRounding, "btnSave").PerformClick()
+        Assert.Contains("The record has been saved.", gchlHandler.GetMessageHistory())
+        Assert.Equal({"4|Down|0", "5|Up|10"}, Shown(Open(Of DBStructure.frmRounding)("mnurounding"), "grdRounding").Skip(4).Take(2))
+    End Sub
+
     ''' <summary>A pricing code CUSTRATE keyed by a customer table, as a set-up puts them in; the IDs of the table and the code.</summary>
     Private Shared Function AddCustomerRateCode() As (TableID As Long, CodeID As Long)
         Dim lEnumID As Long = Exec("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [TextField5]) VALUES ('PRICING_TABLE_TYPE_ENUM', @Enum, 'Customer', @Enum, 'Customer')",
