@@ -547,11 +547,12 @@ Public Class clsEmailLog
             End Select
 
             ' Any send failure, including a run type with no working sender, moves the line to
-            ' Rejected. Lines are picked up by the Outstanding status, so a rejected line is not
-            ' tried again on the next pass. The method then returns the result of that status
-            ' update.
+            ' Rejected and refreshes its header's status. Lines are picked up by the Outstanding
+            ' status, so a rejected line is not tried again on the next pass. The method then
+            ' returns the result of those two updates.
             If Not CreateEmail Then
-                CreateEmail = clsEmailLogLines.UpdateEmailLogLine_StatusAndGroupStatus(typEmailLogLine.ID, LANTAVIA.Enums.EnumEmailLogDetailStatus.Rejected, _typConnection)
+                CreateEmail = clsEmailLogLines.UpdateEmailLogLine_StatusAndGroupStatus(typEmailLogLine.ID, LANTAVIA.Enums.EnumEmailLogDetailStatus.Rejected, _typConnection) AndAlso
+                              clsEmailLogHeader.UpdateEmailLogHeaderStatus_ByLineID(typEmailLogLine.ID, _typConnection)
             End If
 
         Catch ex As Exception

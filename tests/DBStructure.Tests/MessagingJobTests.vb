@@ -75,6 +75,7 @@ Public Class MessagingJobTests
         Using typEmailLog As New DBStructure.clsEmailLog(gtypConnection)
             Assert.True(typEmailLog.CreateOutstandingEmail())
             Assert.Equal(StatusID(EnumEmailLogDetailStatus.Rejected), CLng(Scalar("SELECT [StatusID] FROM [EmailLogLines]")))
+            Assert.Equal("Fail", Scalar("SELECT [Description] FROM [Param] WHERE [ID] = (SELECT [StatusID] FROM [EmailLogHeader])"))
             Assert.Equal(0L, CLng(Scalar("SELECT COUNT(*) FROM [EmailLogLineAddress]")))
             Assert.False(typEmailLog.CreateOutstandingEmail())
         End Using
