@@ -42,7 +42,7 @@ Public Class clsSync
             Return syncResult
         Catch ex As Exception
             Call clsCommonFunctions.DebugWriteline("ERROR : " & System.Reflection.MethodInfo.GetCurrentMethod.Name & " : " & ControlChars.NewLine & ex.Message)
-            _gchlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
     End Function
 
@@ -211,7 +211,7 @@ Public Class clsSync
             syncResult.IsSuccessful = True
             Return syncResult
         Catch ex As Exception
-            _gchlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
     End Function
     Public Function GetSQL_Get2PartKeyGUID(classField As cls_Sync.ClassField, syncConfig As cls_SyncConfig, ByRef stbExtraJoins As System.Text.StringBuilder, typConnection As LANTAVIA.Interfaces.IConnectionVars) As String Implements ISyncConfigMethod.GetSQL_Get2PartKeyGUID
@@ -283,7 +283,7 @@ Public Class clsSync
             sql.AppendLine("END")
             Return sql.ToString()
         Catch ex As Exception
-            _gchlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
     End Function
     Private Function GetInsertSQL(typConnection As LANTAVIA.Interfaces.IConnectionVars, ByVal row As DataRow, syncConfig As cls_SyncConfig, bSyncByID As Boolean) As String
@@ -358,7 +358,7 @@ Public Class clsSync
 
             Return sql.ToString()
         Catch ex As Exception
-            _gchlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
     End Function
     Private Function GetUpdateSQL(typConnection As LANTAVIA.Interfaces.IConnectionVars, ByVal row As DataRow, syncConfig As cls_SyncConfig, bSyncByID As Boolean) As String
@@ -415,7 +415,7 @@ Public Class clsSync
             sql.AppendLine("UpdateDateTimeOffset = " & QuoteSQLLiteral(row("UpdateDateTimeOffset")))
             Return sql.ToString()
         Catch ex As Exception
-            _gchlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
     End Function
     Private Shared Function QuoteSQLLiteral(value As Object) As String
@@ -444,7 +444,7 @@ Public Class clsSync
                 End If
             End If
         Catch ex As Exception
-            _gchlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
         Return strGUID
     End Function
@@ -486,7 +486,7 @@ Public Class clsSync
                     End If
             End Select
         Catch ex As Exception
-            _gchlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
         Return strValue
     End Function
@@ -518,7 +518,7 @@ Public Class clsSync
             Next
             Return syncResults
         Catch ex As Exception
-            _gchlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
     End Function
 
@@ -553,7 +553,7 @@ Public Class clsSync
 
             Return syncResult
         Catch ex As Exception
-            _gchlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
     End Function
     Public Sub UpdateLastGetSyncGUID(typConnection As LANTAVIA.Interfaces.IConnectionVars, syncConfig As cls_SyncConfig) Implements ISyncConfigMethod.UpdateLastGetSyncGUID
@@ -561,7 +561,7 @@ Public Class clsSync
             Dim strSql = "UPDATE SyncConfig SET LastGetSyncGUID = '" & syncConfig.LastGetSyncGUID.ToString() & "' WHERE ClassName = '" & syncConfig.FullClassName & "'"
             typConnection.dbcConnector.ExecSQL(strSql)
         Catch ex As Exception
-            _gchlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
     End Sub
     Public Sub UpdateLastGetSyncID(typConnection As LANTAVIA.Interfaces.IConnectionVars, syncConfig As cls_SyncConfig) Implements ISyncConfigMethod.UpdateLastGetSyncID
@@ -569,7 +569,7 @@ Public Class clsSync
             Dim strSql = "UPDATE SyncConfig SET LastGetSyncID = " & syncConfig.LastGetSyncID & " WHERE ClassName = '" & syncConfig.FullClassName & "'"
             typConnection.dbcConnector.ExecSQL(strSql)
         Catch ex As Exception
-            _gchlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
     End Sub
     Public Sub UpdateSyncRequestDateTime(typConnection As LANTAVIA.Interfaces.IConnectionVars, syncConfig As cls_SyncConfig)
@@ -578,7 +578,7 @@ Public Class clsSync
             strSql &= ControlChars.NewLine & "UPDATE SyncLogStatus SET SyncRequestDateTime = '" & syncConfig.SyncRequestDateTime.ToString(formatDateTimeOffset) & "' WHERE ClassName = '" & syncConfig.ClassName & "'"
             typConnection.dbcConnector.ExecSQL(strSql)
         Catch ex As Exception
-            _gchlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
     End Sub
 
@@ -587,7 +587,7 @@ Public Class clsSync
             Dim strSql As String = "UPDATE SyncConfig SET LastGetSyncDateTime = '" & syncConfig.LastGetSyncDateTime.ToString(formatDateTimeOffset) & "' WHERE ClassName = '" & syncConfig.FullClassName & "'"
             typConnection.dbcConnector.ExecSQL(strSql)
         Catch ex As Exception
-            _gchlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
     End Sub
 
@@ -596,7 +596,7 @@ Public Class clsSync
             Dim strSql As String = "UPDATE SyncConfig SET LastPostSyncGUID = '" & syncConfig.LastPostSyncGUID.ToString() & "' WHERE ClassName = '" & syncConfig.FullClassName & "'"
             typConnection.dbcConnector.ExecSQL(strSql)
         Catch ex As Exception
-            _gchlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
     End Sub
     Public Sub UpdateLastPostSyncID(typConnection As LANTAVIA.Interfaces.IConnectionVars, syncConfig As cls_SyncConfig) Implements ISyncConfigMethod.UpdateLastPostSyncID
@@ -604,7 +604,7 @@ Public Class clsSync
             Dim strSql As String = "UPDATE SyncConfig SET LastPostSyncID = " & syncConfig.LastPostSyncID.ToString() & " WHERE ClassName = '" & syncConfig.FullClassName & "'"
             typConnection.dbcConnector.ExecSQL(strSql)
         Catch ex As Exception
-            _gchlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
     End Sub
 
@@ -613,7 +613,7 @@ Public Class clsSync
             Dim strSql As String = "UPDATE SyncConfig SET LastPostSyncDateTime = '" & syncConfig.LastPostSyncDateTime.ToString(formatDateTimeOffset) & "' WHERE ClassName = '" & syncConfig.FullClassName & "'"
             typConnection.dbcConnector.ExecSQL(strSql)
         Catch ex As Exception
-            _gchlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
     End Sub
     Public Function GetDBVersion(typConnection As LANTAVIA.Interfaces.IConnectionVars) As Decimal Implements ISyncConfigMethod.GetDBVersion
@@ -630,7 +630,7 @@ Public Class clsSync
             End If
             Return dbVersion
         Catch ex As Exception
-            _gchlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
     End Function
 
@@ -655,7 +655,7 @@ Public Class clsSync
             syncResult.IsSuccessful = True
             Return syncResult
         Catch ex As Exception
-            _gchlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
     End Function
     Public Function GetParamReferenceData(typConnection As LANTAVIA.Interfaces.IConnectionVars) As DataSet
@@ -673,7 +673,7 @@ Public Class clsSync
             ds.Tables.Add(dtDetail.Copy())
             Return ds
         Catch ex As Exception
-            _gchlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
     End Function
     Public Function GetParamSyncSQL(typConnection As LANTAVIA.Interfaces.IConnectionVars, syncConfig As cls_SyncConfig, chunkSize As Integer, lastSyncGUID As Guid, lastSyncID As Long, lastSyncDateTime As DateTimeOffset, Optional ByVal dteProcessStartTime As DateTimeOffset = Nothing, Optional bSyncByID As Boolean = False) As cls_Sync.SyncResult
@@ -744,14 +744,14 @@ Public Class clsSync
             syncResult.IsSuccessful = True
             Return syncResult
         Catch ex As Exception
-            _gchlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
     End Function
     Private Function GetReferenceParams(typConnection As LANTAVIA.Interfaces.IConnectionVars) As DataTable
         Try
             Return GetReferenceParams(typConnection, Nothing)
         Catch ex As Exception
-            _gchlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
     End Function
     Public Function GetReferenceParams(typConnection As LANTAVIA.Interfaces.IConnectionVars, paramName As String) As DataTable
@@ -807,7 +807,7 @@ Public Class clsSync
             ds.TableName = "ParamForeignKeys"
             Return ds
         Catch ex As Exception
-            _gchlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
     End Function
     Private Function GetSQLSelectNumFieldColumnNames(typConnection As LANTAVIA.Interfaces.IConnectionVars, params As DataTable, syncConfig As cls_SyncConfig, bSyncByID As Boolean) As String
@@ -826,7 +826,7 @@ Public Class clsSync
             Next
             Return sb.ToString().TrimEnd(vbCrLf)
         Catch ex As Exception
-            _gchlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
     End Function
 

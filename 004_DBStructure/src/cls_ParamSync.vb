@@ -33,8 +33,6 @@ Public Class cls_ParamSync
         End Set
     End Property
 
-    Private _gchlHandler As Handler
-
     Public Function GetDataToSync(ByVal typConnection As IConnectionVars, ByVal syncConfig As cls_SyncConfig, ByVal chunkSize As Integer, ByVal lastSyncGUID As Guid, ByVal lastSyncID As Long, ByVal syncFilters As List(Of cls_Sync.SyncFilter), ByVal lastSyncDateTime As DateTimeOffset, ByVal dteProcessStartTime As DateTimeOffset, ByVal bSyncByID As Boolean) As cls_Sync.SyncResult Implements ISyncConfigMethod.GetDataToSync
 
         Try
@@ -64,7 +62,7 @@ Public Class cls_ParamSync
 
         Catch ex As Exception
             clsCommonFunctions.DebugWriteline("ERROR : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " : " & vbNewLine & ex.Message)
-            _gchlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try
     End Function
 
@@ -105,7 +103,7 @@ Public Class cls_ParamSync
 
             Return lSyncResults
         Catch ex As Exception
-            _gchlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
             Return Nothing
         End Try
     End Function
@@ -150,7 +148,7 @@ Public Class cls_ParamSync
 
             Return sbSQL.ToString
         Catch ex As Exception
-            _gchlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
             Return Nothing
         End Try
     End Function
@@ -263,7 +261,7 @@ Public Class cls_ParamSync
             sResult.IsSuccessful = True
             Return sResult
         Catch ex As Exception
-            _gchlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
             Return Nothing
         End Try
     End Function
@@ -350,7 +348,7 @@ Public Class cls_ParamSync
 
             Return sbSQL.ToString
         Catch ex As Exception
-            _gchlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
             Return Nothing
         End Try
     End Function
@@ -410,7 +408,7 @@ Public Class cls_ParamSync
 
             Return sbUpdateSql.ToString
         Catch ex As Exception
-            _gchlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
             Return Nothing
         End Try
     End Function

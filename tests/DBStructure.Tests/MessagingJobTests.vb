@@ -207,21 +207,28 @@ Public Class MessagingJobTests
 
     <Fact>
     Public Sub SyncConfiguration_OfAParamList_TakesItsChangedRowsIntoAnotherDatabase()
-        ' Two sync configurations made as cls_SyncConfig: the SYNC_TEST list's, and one whose class cannot be had.
+        ' Two sync configurations made as cls_SyncConfig, with a direction and an interval: the SYNC_TEST list's, and one whose class cannot be had.
+        Dim lDirectionID As Long = Insert("INSERT INTO [Param] ([Param], [Code], [Description], [TextField1], [TextField2]) VALUES ('SYNC_DIRECTION', 'DOWN', 'Server to client', 'Server', 'Client')")
         For Each sClassName As String In {"Param.SYNC_TEST", "DBStructure.cls_NoSuchClass"}
-            Assert.True(DBStructure.clsSyncConfig.InsertSyncConfig(New DBStructure.cls_SyncConfig With {.FullClassName = sClassName, .GUID = Guid.NewGuid, .Active = True}, gtypConnection))
+            Assert.True(DBStructure.clsSyncConfig.InsertSyncConfig(New DBStructure.cls_SyncConfig With {.FullClassName = sClassName, .GUID = Guid.NewGuid, .Active = True, .SyncDirectionParamID = lDirectionID, .SyncInterval = 15}, gtypConnection))
         Next
-        For Each sCode As String In {"NORTH", "SOUTH"}
+        ' Two rows of the list, and a third without a GUID.
+        For Each sCode As String In {"NORTH", "SOUTH", "WEST"}
             Insert("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [GUID], [UpdateDateTimeOffset]) VALUES ('SYNC_TEST', @Code, @Description, 7, @Guid, SYSDATETIMEOFFSET())",
-                   New Hashtable From {{"@Code", sCode}, {"@Description", sCode & " depot"}, {"@Guid", Guid.NewGuid.ToString}})
+                   New Hashtable From {{"@Code", sCode}, {"@Description", sCode & " depot"}, {"@Guid", If(sCode = "WEST", DBNull.Value, CObj(Guid.NewGuid.ToString))}})
         Next
 
+        ' The configuration that cannot be had is reported and left out; the list's is valid.
         Dim typConfig As DBStructure.cls_SyncConfig = DBStructure.clsSyncConfig.GetSyncConfigs(gtypConnection).Single
+        Assert.Contains("Unable to retrieve class object for DBStructure.cls_NoSuchClass", gchlHandler.GetMessageHistory())
+        Assert.Equal(SyncConfigStatus.Valid, typConfig.SyncConfigStatus)
         ' The rows changed since the last sync, carried to the other database in the sync's wrapper as JSON.
         Dim typChanged As New LANTAVIA.Entities.cls_Sync.SyncResultWrapper With {.Data = typConfig.SyncConfigClassMethod.GetDataToSync(gtypConnection, typConfig, 0, Guid.Empty, 0, New List(Of LANTAVIA.Entities.cls_Sync.SyncFilter), typConfig.LastGetSyncDateTime, False)}
         typChanged = Newtonsoft.Json.JsonConvert.DeserializeObject(Of LANTAVIA.Entities.cls_Sync.SyncResultWrapper)(Newtonsoft.Json.JsonConvert.SerializeObject(typChanged))
         StartWithNewDatabase("MessagingJobTestSyncTarget")
-        Assert.All(typConfig.SyncConfigClassMethod.SyncUpdate(gtypConnection, typChanged.Data.Data, typConfig, False), Sub(r) Assert.True(r.IsSuccessful, r.Message))
+        ' The rows before the one without a GUID are written; that one is reported, and the call gives no results.
+        Assert.Null(typConfig.SyncConfigClassMethod.SyncUpdate(gtypConnection, typChanged.Data.Data, typConfig, False))
+        Assert.Contains("SyncUpdate: Unrecognized Guid format.", gchlHandler.GetMessageHistory())
         Assert.Equal({"SYNC_TEST|NORTH|NORTH depot|7", "SYNC_TEST|SOUTH|SOUTH depot|7"}, ReadLines("SELECT [Param], [Code], [Description], [NumField1] FROM [Param] WHERE [Param] = 'SYNC_TEST' ORDER BY [Code]"))
     End Sub
 
