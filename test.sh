@@ -3,6 +3,8 @@
 set -e
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
+# Mono can hang unloading a test assembly's AppDomain (its timer thread aborted mid-sort); the runner's exit ends them all.
+export MONO_NO_UNLOAD=1
 dotnet build LANTAVIA.sln -c Release -nologo -v q
 RUNNER="$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe"
 TESTS=$(ls tests/*/bin/Release/net48/*.Tests.dll 2>/dev/null || true)
