@@ -82,7 +82,8 @@ Public Class clsRounding
     End Function
 
     ''' <summary>
-    ''' Updates the rows that have an ID and inserts the others. True when every row was saved.
+    ''' Updates each digit's stored row and inserts a row for a digit that has none, so that a
+    ''' second save keeps one row a digit. True when every row was saved.
     ''' </summary>
     Public Function SaveRounding(ByVal typRounding() As cls_Rounding) As Boolean
         SaveRounding = False
@@ -93,12 +94,8 @@ Public Class clsRounding
                 htParameters.Add("Digit", typRow.Digit)
                 htParameters.Add("DirectionID", typRow.DirectionID)
                 htParameters.Add("NearestValue", typRow.NearestValue)
-                If typRow.ID > 0 Then
-                    htParameters.Add("ID", typRow.ID)
-                    bOK = bOK And _typConnection.dbcConnector.ExecSQL("UPDATE [Rounding] SET [Digit] = @Digit, [DirectionID] = @DirectionID, [NearestValue] = @NearestValue WHERE [ID] = @ID", htParameters)
-                Else
-                    bOK = bOK And _typConnection.dbcConnector.ExecSQL("INSERT INTO [Rounding] ([Digit], [DirectionID], [NearestValue]) VALUES (@Digit, @DirectionID, @NearestValue)", htParameters)
-                End If
+                bOK = bOK And _typConnection.dbcConnector.ExecSQL("UPDATE [Rounding] SET [DirectionID] = @DirectionID, [NearestValue] = @NearestValue WHERE [Digit] = @Digit", htParameters)
+                bOK = bOK And _typConnection.dbcConnector.ExecSQL("INSERT INTO [Rounding] ([Digit], [DirectionID], [NearestValue]) SELECT @Digit, @DirectionID, @NearestValue WHERE NOT EXISTS (SELECT 1 FROM [Rounding] WHERE [Digit] = @Digit)", htParameters)
             Next
             SaveRounding = bOK
         Catch ex As Exception

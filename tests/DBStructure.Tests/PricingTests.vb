@@ -300,7 +300,7 @@ Public Class PricingTests
     End Sub
 
     <Fact>
-    Public Sub Rounding_RefusesADigitWithoutDirection_SavesAndShowsTheRules()
+    Public Sub Rounding_RefusesADigitWithoutDirection_SavesTwiceAndShowsOneRuleADigit()
         Dim lUpID As Long = CLng(Scalar("SELECT [ID] FROM [Param] WHERE [Param] = 'ROUNDING_DIRECTION' AND [NumField1] = @Value", New Hashtable From {{"@Value", CInt(enumRoundingDirection.Up)}}))
         Dim frmRounding As DBStructure.frmRounding = Open(Of DBStructure.frmRounding)("mnurounding")
         Dim dtvRounding As DataView = Grid(frmRounding, "grdRounding")
@@ -311,8 +311,12 @@ Public Class PricingTests
             drvDigit("NearestValue") = If(CInt(drvDigit("Digit")) < 5, 0, 10)
         Next
         Assert.Contains("The record has been saved.", Click(frmRounding, "btnSave"))
+        dtvRounding(5)("DirectionID") = CLng(Scalar("SELECT [ID] FROM [Param] WHERE [Param] = 'ROUNDING_DIRECTION' AND [NumField1] = @Value", New Hashtable From {{"@Value", CInt(enumRoundingDirection.Down)}}))
+        dtvRounding(5)("DirectionCode") = "Down"
+        dtvRounding(5)("NearestValue") = 20
+        Assert.Contains("The record has been saved.", Click(frmRounding, "btnSave"))
         Dim lstShown As List(Of String) = Shown(Open(Of DBStructure.frmRounding)("mnurounding"), "grdRounding")
-        Assert.Equal({"0|Up|0", "9|Up|10"}, {lstShown(0), lstShown(9)})
+        Assert.Equal({"0|Up|0", "5|Down|20", "9|Up|10"}, {lstShown(0), lstShown(5), lstShown(9)})
     End Sub
 
     <Fact>
