@@ -714,7 +714,7 @@ Namespace DevExpress.XtraGrid.Views.Base
                     Dim t = GetColumnType(col)
                     Dim dgc As DataGridViewColumn
                     If TypeOf col.ColumnEdit Is RepositoryItemCheckEdit OrElse (col.ColumnEdit Is Nothing AndAlso t Is GetType(Boolean)) Then
-                        Dim chk = New DataGridViewCheckBoxColumn
+                        Dim chk = New DataGridViewCheckBoxColumn With {.CellTemplate = New StoredValueCheckBoxCell}
                         If TypeOf col.ColumnEdit Is RepositoryItemCheckEdit Then
                             Dim ri = CType(col.ColumnEdit, RepositoryItemCheckEdit)
                             If Not TypeOf ri.ValueChecked Is Boolean Then chk.TrueValue = ri.ValueChecked : chk.FalseValue = ri.ValueUnchecked
@@ -1144,6 +1144,20 @@ Namespace DevExpress.XtraGrid.Views.Base
         Protected Overridable Sub OnRowCellStyle(ByVal iRow As Integer, ByVal col As GridColumn, ByVal oValue As Object, ByVal app As AppearanceObject)
         End Sub
 #End Region
+    End Class
+
+    ''' <summary>
+    ''' The grid's check cell. Mono's check cell draws and toggles a Boolean value alone, so a value that the column's
+    ''' editor stores for a tick (ValueChecked, such as 1) is read as True, and any other as False.
+    ''' </summary>
+    Friend Class StoredValueCheckBoxCell
+        Inherits DataGridViewCheckBoxCell
+        Protected Overrides Function GetValue(ByVal rowIndex As Integer) As Object
+            Dim v = MyBase.GetValue(rowIndex)
+            Dim ri = TryCast(TryCast(OwningColumn?.Tag, GridColumn)?.ColumnEdit, RepositoryItemCheckEdit)
+            If ri Is Nothing OrElse TypeOf ri.ValueChecked Is Boolean OrElse v Is Nothing OrElse IsDBNull(v) Then Return v
+            Return Object.Equals(Convert.ToString(v), Convert.ToString(ri.ValueChecked))
+        End Function
     End Class
 
 End Namespace

@@ -81,6 +81,19 @@ Public Class ScreenTests
         Application.DoEvents()
     End Sub
 
+    ''' <summary>A user's click on the check box of a grid's cell, then on to another control (the grid ends the edit).</summary>
+    Private Shared Sub ClickBox(ByVal frmForm As Form, ByVal sGrid As String, ByVal iRow As Integer, ByVal sColumn As String)
+        Dim dgvGrid As DataGridView = Cells(frmForm, sGrid)
+        Dim iColumn As Integer = dgvGrid.Columns.Cast(Of DataGridViewColumn).Single(Function(c) c.HeaderText = sColumn).Index
+        Dim rctCell As Drawing.Rectangle = dgvGrid.GetCellDisplayRectangle(iColumn, iRow, False)
+        Dim mseClick As New MouseEventArgs(MouseButtons.Left, 1, rctCell.X + rctCell.Width \ 2, rctCell.Y + rctCell.Height \ 2, 0)
+        For Each sEvent As String In {"OnMouseDown", "OnMouseClick", "OnMouseUp"}
+            GetType(DataGridView).GetMethod(sEvent, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(dgvGrid, {mseClick})
+        Next
+        dgvGrid.EndEdit()
+        Application.DoEvents()
+    End Sub
+
     ''' <summary>Runs actOpen with the messages shown, closing each box (or dialog) that opens meanwhile.</summary>
     Private Shared Sub WithBoxClosed(ByVal actOpen As Action)
         gchlHandler.SuppressMessages = False
@@ -112,7 +125,7 @@ Public Class ScreenTests
     End Sub
 
     <Fact>
-    Public Sub ProductPriceLevels_GridTakesItsColumnStyles_AndAPriceTypedInAnotherRow()
+    Public Sub ProductPriceLevels_GridTakesItsColumnStyles_APriceTypedInAnotherRow_AndAFilledLevelStaysTicked()
         Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [PriceLevel] ([Code], [Description], [DiscountLevel]) VALUES ('RETAIL', 'Retail', 1)"))
         Dim lUnitID As Long = Exec("INSERT INTO [Param] ([Param], [Code], [Description]) VALUES ('UNIT_OF_MEASURE', 'EA', 'Each')")
         Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [Product] ([PrincipalID], [Code], [LongDescription], [Sales_UOMID]) VALUES (@Principal, 'PROD1', 'First product', @Unit), (@Principal, 'PROD2', 'Second product', @Unit)",
@@ -124,6 +137,18 @@ Public Class ScreenTests
         Assert.Equal({"Product Code", "Product Description", "Product Group", "Unit", "Effective Date", "Last Cost", "Std Cost", "RETAIL"}, Headers(frmLevels, "grdPriceLevel"))
         Type(frmLevels, "grdPriceLevel", 1, "RETAIL", "9.95")
         Assert.Equal({"PROD1|First product||EA||0.000000|0.000000|0.000000", "PROD2|Second product||EA||0.000000|0.000000|9.950000"}, Shown(frmLevels, "grdPriceLevel"))
+        ' Fill Price sets the ticked level's prices and leaves its box ticked; a click clears it, and the next Fill Price finds no level.
+        ClickBox(frmLevels, "grdPriceLevelSelect", 0, "Select")
+        CType(Ctl(Of Control)(frmLevels, "rdoSetAmountTo"), Object).Checked = True
+        Ctl(Of Control)(frmLevels, "txtAmount").Text = "12.35"
+        Ctl(Of Button)(frmLevels, "btnPreviewResult").PerformClick()
+        Assert.Equal({"True|RETAIL|Retail|0.00|0.00"}, Shown(frmLevels, "grdPriceLevelSelect"))
+        Assert.Equal({"PROD1|First product||EA||0.000000|0.000000|12.000000", "PROD2|Second product||EA||0.000000|0.000000|12.000000"}, Shown(frmLevels, "grdPriceLevel"))
+        ClickBox(frmLevels, "grdPriceLevelSelect", 0, "Select")
+        Assert.Equal({"False|RETAIL|Retail|0.00|0.00"}, Shown(frmLevels, "grdPriceLevelSelect"))
+        gchlHandler.GetMessageHistory()
+        Ctl(Of Button)(frmLevels, "btnPreviewResult").PerformClick()
+        Assert.Contains("Please select at least one price level.", gchlHandler.GetMessageHistory())
     End Sub
 
     <Fact>
