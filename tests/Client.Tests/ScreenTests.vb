@@ -64,16 +64,21 @@ Public Class ScreenTests
         Return Cells(frmForm, sGrid).Columns.Cast(Of DataGridViewColumn).Select(Function(c) c.HeaderText).ToList
     End Function
 
+    ''' <summary>The user's click on a cell of the grid (at its centre, where a check box is); the grid's index of the column headed sColumn.</summary>
+    Private Shared Function ClickCell(ByVal dgvGrid As DataGridView, ByVal iRow As Integer, ByVal sColumn As String) As Integer
+        Dim iColumn As Integer = dgvGrid.Columns.Cast(Of DataGridViewColumn).Single(Function(c) c.HeaderText = sColumn).Index
+        Dim rctCell As Drawing.Rectangle = dgvGrid.GetCellDisplayRectangle(iColumn, iRow, False)
+        Dim mseClick As New MouseEventArgs(MouseButtons.Left, 1, rctCell.X + rctCell.Width \ 2, rctCell.Y + rctCell.Height \ 2, 0)
+        For Each sEvent As String In {"OnMouseDown", "OnMouseClick", "OnMouseUp"}
+            GetType(DataGridView).GetMethod(sEvent, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(dgvGrid, {mseClick})
+        Next
+        Return iColumn
+    End Function
+
     ''' <summary>Types sText into a cell of the grid, as a user does; with bMoveOn the next cell of the row takes the focus (Enter).</summary>
     Private Shared Sub Type(ByVal frmForm As Form, ByVal sGrid As String, ByVal iRow As Integer, ByVal sColumn As String, ByVal sText As String, Optional ByVal bMoveOn As Boolean = False)
         Dim dgvGrid As DataGridView = Cells(frmForm, sGrid)
-        Dim iColumn As Integer = dgvGrid.Columns.Cast(Of DataGridViewColumn).Single(Function(c) c.HeaderText = sColumn).Index
-        ' The user's click on the cell.
-        Dim rctCell As Drawing.Rectangle = dgvGrid.GetCellDisplayRectangle(iColumn, iRow, False)
-        Dim mseClick As New MouseEventArgs(MouseButtons.Left, 1, rctCell.X + 2, rctCell.Y + 2, 0)
-        For Each sEvent As String In {"OnMouseDown", "OnMouseUp"}
-            GetType(DataGridView).GetMethod(sEvent, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(dgvGrid, {mseClick})
-        Next
+        Dim iColumn As Integer = ClickCell(dgvGrid, iRow, sColumn)
         dgvGrid.BeginEdit(True)
         dgvGrid.EditingControl.Text = sText
         dgvGrid.NotifyCurrentCellDirty(True)
@@ -83,14 +88,8 @@ Public Class ScreenTests
 
     ''' <summary>A user's click on the check box of a grid's cell, then on to another control (the grid ends the edit).</summary>
     Private Shared Sub ClickBox(ByVal frmForm As Form, ByVal sGrid As String, ByVal iRow As Integer, ByVal sColumn As String)
-        Dim dgvGrid As DataGridView = Cells(frmForm, sGrid)
-        Dim iColumn As Integer = dgvGrid.Columns.Cast(Of DataGridViewColumn).Single(Function(c) c.HeaderText = sColumn).Index
-        Dim rctCell As Drawing.Rectangle = dgvGrid.GetCellDisplayRectangle(iColumn, iRow, False)
-        Dim mseClick As New MouseEventArgs(MouseButtons.Left, 1, rctCell.X + rctCell.Width \ 2, rctCell.Y + rctCell.Height \ 2, 0)
-        For Each sEvent As String In {"OnMouseDown", "OnMouseClick", "OnMouseUp"}
-            GetType(DataGridView).GetMethod(sEvent, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(dgvGrid, {mseClick})
-        Next
-        dgvGrid.EndEdit()
+        ClickCell(Cells(frmForm, sGrid), iRow, sColumn)
+        Cells(frmForm, sGrid).EndEdit()
         Application.DoEvents()
     End Sub
 
