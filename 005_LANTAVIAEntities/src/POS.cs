@@ -196,16 +196,26 @@ namespace LANTAVIA.Entities
         [cls_Sync.Field(Sync = true, LookUpFieldName = "ReferenceTypeID")]
         public long ReferenceID { get; set; }
         /// <summary>
-        /// This class declares its own ReferenceTypeID property without "new", so it has separate
-        /// storage from the base field. New attributes created by UpdateAttribute copy the base
-        /// field, not this property.
+        /// Hides the base field so that sync metadata can be attached, while keeping a single
+        /// stored value in base.ReferenceTypeID. New attributes created by UpdateAttribute copy
+        /// that value.
         /// </summary>
         [cls_Sync.Field(Sync = true, GUIDLookup = true, GUIDLookupTable = "PARAM",
                         DependantClass = "Param.POS_ATTRIBUTE_REFERENCE",
                         LookupTableName = "Param.POS_ATTRIBUTE_REFERENCE",
                         LookupTableFieldName = "ID",
                         LookupReferenceTableFieldName = "NumField2")]
-        public long ReferenceTypeID { get; set; }
+        public new long ReferenceTypeID
+        {
+            get
+            {
+                return base.ReferenceTypeID;
+            }
+            set
+            {
+                base.ReferenceTypeID = value;
+            }
+        }
         [cls_Sync.Field(Sync = true)]
         public string ClickFunction { get; set; } = "";
         [cls_Sync.Field(Sync = true)]
