@@ -1,5 +1,6 @@
 using System;
 using System.ComponentModel;
+using System.Globalization;
 
 namespace LANTAVIA.Entities
 {
@@ -24,7 +25,7 @@ namespace LANTAVIA.Entities
             {
                 // Text that does not parse sets the value to 0, because TryParse writes 0 on
                 // failure.
-                decimal.TryParse(value, out _decUnitValue);
+                decimal.TryParse(value, NumberStyles.Currency, CultureInfo.CurrentCulture, out _decUnitValue);
             }
         }
         Int64 _lBankQuantity = 0;
@@ -51,7 +52,7 @@ namespace LANTAVIA.Entities
             set
             {
                 // As with UnitValue, bad input becomes 0 and raises no error.
-                decimal.TryParse(value, out _decBankValue);
+                decimal.TryParse(value, NumberStyles.Currency, CultureInfo.CurrentCulture, out _decBankValue);
             }
         }
     }
