@@ -26,7 +26,7 @@ namespace LANTAVIA.Entities
         public Int64 ID
         {
             get { return _lID; }
-            set { _lID = value; PropertyChanged?.Invoke(this, new PropertyChangedEventArgs(nameof(ID))); }
+            set { _lID = value; PropertyChanged?.Invoke(this, new PropertyChangedEventArgs(nameof(ID))); PropertyChanged?.Invoke(this, new PropertyChangedEventArgs(nameof(IsLoggedOn))); PropertyChanged?.Invoke(this, new PropertyChangedEventArgs(nameof(IsLoggedOff))); }
         }
 
         [Bindable(true)]
