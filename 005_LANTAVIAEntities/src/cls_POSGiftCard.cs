@@ -70,7 +70,7 @@ namespace LANTAVIA.Entities
                     // different cultures. Unparseable text throws FormatException.
                     ExpiryDate = Convert.ToDateTime(value);
                 }
-                PropertyChanged?.Invoke(this, new PropertyChangedEventArgs(nameof(ExpiryDate)));
+                PropertyChanged?.Invoke(this, new PropertyChangedEventArgs(nameof(ExpiryDateString)));
             }
         }
 
