@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
+using System.Globalization;
 using System.Threading;
 using LANTAVIA.Enums;
 
@@ -108,19 +109,19 @@ namespace LANTAVIA.Entities {
         public string SubTotalString {
             get => LANTAVIA.clsNumbers.FormatCurrency(System.Convert.ToDecimal(SubTotal), 2, 2);
             // Val ignores culture and returns 0 for text that does not start with a number.
-            set { SubTotal = System.Convert.ToDouble(Microsoft.VisualBasic.Conversion.Val(value)); PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("SubTotalString")); }
+            set { SubTotal = System.Convert.ToDouble(Microsoft.VisualBasic.Conversion.Val(value.Replace("$", "").Replace(",", ""))); PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("SubTotalString")); }
         }
 
         [Bindable(true)]
         public string TaxString {
             get => LANTAVIA.clsNumbers.FormatCurrency(System.Convert.ToDecimal(Tax), 2, 2);
-            set { Tax = System.Convert.ToDouble(Microsoft.VisualBasic.Conversion.Val(value)); PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("TaxString")); }
+            set { Tax = System.Convert.ToDouble(Microsoft.VisualBasic.Conversion.Val(value.Replace("$", "").Replace(",", ""))); PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("TaxString")); }
         }
 
         [Bindable(true)]
         public string TotalAmountString {
             get => LANTAVIA.clsNumbers.FormatCurrency(System.Convert.ToDecimal(_dblTotalAmount), 2, 2);
-            set { _dblTotalAmount = System.Convert.ToDouble(Microsoft.VisualBasic.Conversion.Val(value)); PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("TotalAmountString")); }
+            set { TotalAmount = System.Convert.ToDouble(Microsoft.VisualBasic.Conversion.Val(value.Replace("$", "").Replace(",", ""))); PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("TotalAmountString")); }
         }
 
         [Bindable(true)]
@@ -135,7 +136,7 @@ namespace LANTAVIA.Entities {
         [Bindable(true)]
         public string RoundingAmountString {
             get => LANTAVIA.clsNumbers.FormatCurrency(System.Convert.ToDecimal(TotalExtraCharges), 2, 2);
-            set { TotalExtraCharges = Microsoft.VisualBasic.Conversion.Val(value); PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("RoundingAmountString")); }
+            set { TotalExtraCharges = Microsoft.VisualBasic.Conversion.Val(value.Replace("$", "").Replace(",", "")); PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("RoundingAmountString")); }
         }
 
         [Bindable(true)]
@@ -143,7 +144,7 @@ namespace LANTAVIA.Entities {
             get => LANTAVIA.clsNumbers.FormatCurrency(_decTenderTotal, 2, 2);
             // TryParse leaves 0 on text it cannot parse, so unparseable input resets the tender
             // total to zero before recalculating. Parsing follows the current culture.
-            set { decimal.TryParse(value, out _decTenderTotal); UpdateTenderAmounts(_decTenderTotal, _dblTotalAmount, _bIsCreditNote); }
+            set { decimal.TryParse(value, NumberStyles.Currency, CultureInfo.CurrentCulture, out _decTenderTotal); UpdateTenderAmounts(_decTenderTotal, _dblTotalAmount, _bIsCreditNote); }
         }
 
         [Bindable(true)]
@@ -154,13 +155,13 @@ namespace LANTAVIA.Entities {
             get => LANTAVIA.clsNumbers.FormatCurrency(_decLaybyRefundAmount, 2, 2);
             // A failed parse gives 0 here too. The recalculation that follows then replaces the
             // refund amount from the tender total.
-            set { decimal.TryParse(value, out _decLaybyRefundAmount); UpdateTenderAmounts(_decTenderTotal, _dblTotalAmount, _bIsCreditNote); }
+            set { decimal.TryParse(value, NumberStyles.Currency, CultureInfo.CurrentCulture, out _decLaybyRefundAmount); UpdateTenderAmounts(_decTenderTotal, _dblTotalAmount, _bIsCreditNote); }
         }
 
         [Bindable(true)]
         public string ChangeString {
             get => LANTAVIA.clsNumbers.FormatCurrency(Change, 2, 2);
-            set {decimal.TryParse(value, out decimal dec);  Change = dec; PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("ChangeString")); }
+            set {decimal.TryParse(value, NumberStyles.Currency, CultureInfo.CurrentCulture, out decimal dec);  Change = dec; PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("ChangeString")); }
         }
 
         [Bindable(true)]
@@ -194,7 +195,7 @@ namespace LANTAVIA.Entities {
         [Bindable(true)]
         public string OutstandingAmountString {
             get => LANTAVIA.clsNumbers.FormatCurrency(OutstandingAmount, 2, 2);
-            set { decimal.TryParse(value, out decimal dec); OutstandingAmount = dec; PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("OutstandingAmount")); }
+            set { decimal.TryParse(value, NumberStyles.Currency, CultureInfo.CurrentCulture, out decimal dec); OutstandingAmount = dec; PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("OutstandingAmount")); }
         }
 
         [Bindable(true)]
@@ -255,49 +256,49 @@ namespace LANTAVIA.Entities {
         [Bindable(true)]
         public string FastCashExact {
             get => LANTAVIA.clsNumbers.FormatCurrency(_decFastCashExact, 2, 2);
-            set { _decFastCashExact = Convert.ToDecimal(Microsoft.VisualBasic.Conversion.Val(value)); PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("FastCashExact")); }
+            set { _decFastCashExact = Convert.ToDecimal(Microsoft.VisualBasic.Conversion.Val(value.Replace("$", "").Replace(",", ""))); PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("FastCashExact")); }
         }
 
         [Bindable(true)]
         public string FastCashNext5 {
             get => LANTAVIA.clsNumbers.FormatCurrency(_decFastCashNext5, 2, 2);
-            set { _decFastCashNext5 = Convert.ToDecimal(Microsoft.VisualBasic.Conversion.Val(value)); PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("FastCashNext5")); }
+            set { _decFastCashNext5 = Convert.ToDecimal(Microsoft.VisualBasic.Conversion.Val(value.Replace("$", "").Replace(",", ""))); PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("FastCashNext5")); }
         }
 
         [Bindable(true)]
         public string FastCashNext10 {
             get => LANTAVIA.clsNumbers.FormatCurrency(_decFastCashNext10, 2, 2);
-            set { _decFastCashNext10 = Convert.ToDecimal(Microsoft.VisualBasic.Conversion.Val(value)); PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("FastCashNext10")); }
+            set { _decFastCashNext10 = Convert.ToDecimal(Microsoft.VisualBasic.Conversion.Val(value.Replace("$", "").Replace(",", ""))); PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("FastCashNext10")); }
         }
 
         [Bindable(true)]
         public string FastCashNext20 {
             get => LANTAVIA.clsNumbers.FormatCurrency(_decFastCashNext20, 2, 2);
-            set { _decFastCashNext20 = Convert.ToDecimal(Microsoft.VisualBasic.Conversion.Val(value)); PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("FastCashNext20")); }
+            set { _decFastCashNext20 = Convert.ToDecimal(Microsoft.VisualBasic.Conversion.Val(value.Replace("$", "").Replace(",", ""))); PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("FastCashNext20")); }
         }
 
         [Bindable(true)]
         public string FastCashNext50 {
             get => LANTAVIA.clsNumbers.FormatCurrency(_decFastCashNext50, 2, 2);
-            set { _decFastCashNext50 = Convert.ToDecimal(Microsoft.VisualBasic.Conversion.Val(value)); PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("FastCashNext50")); }
+            set { _decFastCashNext50 = Convert.ToDecimal(Microsoft.VisualBasic.Conversion.Val(value.Replace("$", "").Replace(",", ""))); PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("FastCashNext50")); }
         }
 
         [Bindable(true)]
         public string FastCashNext5AndCoins {
             get => LANTAVIA.clsNumbers.FormatCurrency(_decFastCashNext5AndCoins, 2, 2);
-            set { _decFastCashNext5AndCoins = Convert.ToDecimal(Microsoft.VisualBasic.Conversion.Val(value)); PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("FastCashNext5AndCoins")); }
+            set { _decFastCashNext5AndCoins = Convert.ToDecimal(Microsoft.VisualBasic.Conversion.Val(value.Replace("$", "").Replace(",", ""))); PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("FastCashNext5AndCoins")); }
         }
 
         [Bindable(true)]
         public string FastCashNext10AndCoins {
             get => LANTAVIA.clsNumbers.FormatCurrency(_decFastCashNext10AndCoins, 2, 2);
-            set { _decFastCashNext10AndCoins = Convert.ToDecimal(Microsoft.VisualBasic.Conversion.Val(value)); PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("FastCashNext10AndCoins")); }
+            set { _decFastCashNext10AndCoins = Convert.ToDecimal(Microsoft.VisualBasic.Conversion.Val(value.Replace("$", "").Replace(",", ""))); PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("FastCashNext10AndCoins")); }
         }
 
         [Bindable(true)]
         public string FastCashNext20AndCoins {
             get => LANTAVIA.clsNumbers.FormatCurrency(_decFastCashNext20AndCoins, 2, 2);
-            set { _decFastCashNext20AndCoins = Convert.ToDecimal(Microsoft.VisualBasic.Conversion.Val(value)); PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("FastCashNext20AndCoins")); }
+            set { _decFastCashNext20AndCoins = Convert.ToDecimal(Microsoft.VisualBasic.Conversion.Val(value.Replace("$", "").Replace(",", ""))); PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("FastCashNext20AndCoins")); }
         }
 
         [Bindable(true)]
@@ -305,7 +306,7 @@ namespace LANTAVIA.Entities {
             get => LANTAVIA.clsNumbers.FormatCurrency(_decFastCashNext50AndCoins, 2, 2);
             // Unlike the Val-based fast-cash setters, this one parses with the current culture and
             // gives 0 for unparseable text.
-            set { decimal.TryParse(value, out _decFastCashNext50AndCoins); PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("FastCashNext50AndCoins")); }
+            set { decimal.TryParse(value, NumberStyles.Currency, CultureInfo.CurrentCulture, out _decFastCashNext50AndCoins); PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("FastCashNext50AndCoins")); }
         }
 
         [Bindable(true)]
@@ -522,7 +523,10 @@ namespace LANTAVIA.Entities {
             PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("OutstandingAmount"));
             PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("Change"));
             PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("LaybyRefundAmount"));
-            PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("RoundingAmount"));
+            PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("RoundingAmountString"));
+            PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("ChangeString"));
+            PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("OutstandingAmountString"));
+            PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("TenderAmountString"));
 
             PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("TenderTotalString"));
             PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("LaybyRefundAmountString"));
