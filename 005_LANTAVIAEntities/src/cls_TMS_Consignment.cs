@@ -461,6 +461,8 @@ namespace LANTAVIA.Entities
                         for (int i = 0; i <= ConsignmentLines.Count() - 1; i++)
                         {
                             var line = ConsignmentLines[i];
+                            if (lCommodityID >= 0 && line.CommodityID != lCommodityID)
+                                continue;
                             decimal convertedWeight = 0;
 
                             // When loop through the consignment lines the only key that gets populated
