@@ -171,6 +171,13 @@ namespace LANTAVIA.Entities
                     // Declared metrics are refreshed only on this branch. When declared items and
                     // pallets are both zero, a copy of the normal metrics comes back instead.
                     SaveDeclareMetricsToClass();
+                    // Declared values count as absent when items and pallets are both zero, even if weight
+                    // or cubic is set. For example, declared weight 50 with 0 items and 0 pallets is
+                    // replaced by the normal metrics. The clone keeps later writes off _normalMetrics.
+                    if (_declaredMetrics.Items == 0 && _declaredMetrics.Pallets == 0)
+                    {
+                        return (LineMetrics)_normalMetrics.Clone();
+                    }
                     return _declaredMetrics;
                 }
                 else
@@ -264,14 +271,6 @@ namespace LANTAVIA.Entities
             declaredMetrics.Length = (decimal)DeclaredLength;
             declaredMetrics.Height = (decimal)DeclaredHeight;
             declaredMetrics.Cubic = DeclaredCubic;
-
-            // Declared values count as absent when items and pallets are both zero, even if weight
-            // or cubic is set. For example, declared weight 50 with 0 items and 0 pallets is
-            // replaced by the normal metrics. The clone keeps later writes off _normalMetrics.
-            if (_declaredMetrics.Items == 0 && _declaredMetrics.Pallets == 0)
-            {
-                _declaredMetrics = (LineMetrics)_normalMetrics.Clone();
-            }
         }
 
         /// <summary>
@@ -306,7 +305,7 @@ namespace LANTAVIA.Entities
             if (_declaredMetrics != null)
             {
                 // This test also accepts a nonzero cubic, unlike the fallback in
-                // SaveDeclareMetricsToClass. Declared cubic 2.5 with zero items and pallets is
+                // the Metrics getter. Declared cubic 2.5 with zero items and pallets is
                 // written back here, although the getter would swap in the normal metrics.
                 if (_declaredMetrics.Cubic != 0.0 || _declaredMetrics.Items != 0 || _declaredMetrics.Pallets != 0)
                 {
