@@ -52,16 +52,16 @@ namespace LANTAVIA.Entities
 			{
 				// create the table
 				DataTable dt = new DataTable("Table");
-				// Columns come from the public fields of the type found by reflection, named and
-				// typed after each field.
-				FieldInfo[] fi = null;
+				// Columns come from the public properties of the type found by reflection, named and
+				// typed after each property.
+				PropertyInfo[] pi = null;
 
-				fi = typeof(cls_TMS_ManifestConsignmentCost).GetFields();
+				pi = typeof(cls_TMS_ManifestConsignmentCost).GetProperties();
 
 				// create the columns for our table
-				foreach (FieldInfo finfo in fi)
+				foreach (PropertyInfo pinfo in pi)
 				{
-					dt.Columns.Add(finfo.Name, finfo.FieldType);
+					dt.Columns.Add(pinfo.Name, pinfo.PropertyType);
 				}
 
 				// populate it with values
@@ -70,9 +70,9 @@ namespace LANTAVIA.Entities
 					foreach (var ManifestCost in dicManifestCost[key])
 					{
 						DataRow row = dt.NewRow();
-						foreach (FieldInfo finfo in fi)
+						foreach (PropertyInfo pinfo in pi)
 						{
-							row[finfo.Name] = finfo.GetValue(ManifestCost);
+							row[pinfo.Name] = pinfo.GetValue(ManifestCost, null);
 						}
 						dt.Rows.Add(row);
 					}
