@@ -1,5 +1,6 @@
 using System;
 using System.ComponentModel;
+using System.Globalization;
 
 namespace LANTAVIA.Entities
 {
@@ -22,7 +23,7 @@ namespace LANTAVIA.Entities
             }
             set
             {
-                decimal.TryParse(value, out _decUnitValue);
+                decimal.TryParse(value, NumberStyles.Currency, CultureInfo.CurrentCulture, out _decUnitValue);
                 // The total is passed through ToString and parsed again in the NewFloatValue
                 // setter, so it depends on the current culture's format; bad unit input gives a
                 // unit of 0 and a total of 0.
@@ -58,7 +59,7 @@ namespace LANTAVIA.Entities
             {
                 // A string that does not parse leaves the value at 0. Setting this directly is
                 // overwritten by the next quantity or unit change.
-                decimal.TryParse(value, out _decNewFloatValue);
+                decimal.TryParse(value, NumberStyles.Currency, CultureInfo.CurrentCulture, out _decNewFloatValue);
             }
         }
     }
