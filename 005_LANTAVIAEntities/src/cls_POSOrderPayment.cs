@@ -1,5 +1,6 @@
 using LANTAVIA.Entities;
 using System;
+using System.Globalization;
 
 namespace LANTAVIA.Entities
 {
@@ -41,7 +42,7 @@ namespace LANTAVIA.Entities
             // Stored as a decimal and shown as formatted currency to 2 places.
             get { return clsNumbers.FormatCurrency(_decPaymentAmount, 2, 2); }
             // Text that fails to parse sets the amount to 0, as TryParse does on failure.
-            set { decimal.TryParse(value, out _decPaymentAmount); }
+            set { decimal.TryParse(value, NumberStyles.Currency, CultureInfo.CurrentCulture, out _decPaymentAmount); }
         }
     }
 }
