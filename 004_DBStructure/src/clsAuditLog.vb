@@ -4,7 +4,7 @@ Imports LANTAVIA.Enums
 
 ''' <summary>
 ''' Writes the [AuditLog] rows (who did what to which record, from which PC); the columns are the
-''' ones clsServerQueue.8 inserts directly.
+''' ones clsServerQueue.LabelVerificationAndReservations inserts directly.
 ''' </summary>
 Public Class clsAuditLog
 

@@ -2,8 +2,8 @@ namespace LANTAVIA.Enums
 {
     /// <summary>
     /// The action of a ServerQueue entry (ServerQueue.ActionEnum), one numbering for every
-    /// reference type. The stock movement picks use 42, 43 and 45, which clsServerQueue.10
-    /// compares as plain numbers.
+    /// reference type. The stock movement picks use 42, 43 and 45, which
+    /// clsServerQueue.StockMovementAndSalesOrderPicks compares as plain numbers.
     /// </summary>
     public enum eServerQueueAction
     {
