@@ -609,7 +609,7 @@ namespace LANTAVIA.Enums
         Code = DefaultValue, _Value = DefaultValue, FIRST_ITEM = DefaultValue,
         ReturnDefault = DefaultValue, Integer = DefaultValue, tString = DefaultValue,
         ReturnValue = DefaultValue, modTable = DefaultValue, modTableRecord = DefaultValue,
-        // clsImport.12 tests DatasetIsEmpty results against these three, so they carry TrueFalseErrorType's numbers (_Error, _False, _True).
+        // clsImport.PricingHeaderAndProducts tests DatasetIsEmpty results against these three, so they carry TrueFalseErrorType's numbers (_Error, _False, _True).
         Error = -1, Success = 0, NoRecordsFound = DefaultValue,
         // Names the callers use for the members above.
         eRet_ID = DefaultValue, RV_ID = DefaultValue
