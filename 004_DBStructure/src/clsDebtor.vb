@@ -653,7 +653,6 @@ Public Class clsDebtor
                 ' below need it as their EventSetupID.
                 lEventSetupID = typConnection.dbcConnector.Identity
             ElseIf typEventSetup._Deleted Then
-                '029
                 'Notification got Deleted
                 bOK = clsEventSetup.DeleteEventSetup(typEventSetup, typConnection, True)
             Else
@@ -1079,7 +1078,6 @@ Public Class clsDebtor
                     ' stored image is kept.
                     sSQL = sSQL & ", [Logo] = " & sImageName
                 End If
-                '91 
                 sSQL = sSQL & ", [UseLogoOnDespatchDoc] = " & .UseLogoOnDespatchDoc
                 ' Trim with NewLine's characters removes any leading or trailing CR and LF
                 ' characters, not just whole pairs. Example: vbCrLf & "Copy A" & vbCrLf & vbCrLf
@@ -1088,19 +1086,14 @@ Public Class clsDebtor
                 sSQL = sSQL & ", [OverrideDefaultDespatchCopyNames] = " & .OverrideDefaultDespatchCopyNames
                 sSQL = sSQL & ", [DeliveryRunID] = " & .DeliveryRunID
                 sSQL = sSQL & ", [AltCustomerGroupID] = " & .AltCustomerGroupID
-                'TS#016
                 sSQL = sSQL & ", [AutoPrintConsignment] = " & .AutoPrintConsignment
                 sSQL = sSQL & ", [ConsignPrinterName] = " & typConnection.dbcConnector.Str2SQL(.ConsignPrinterName)
                 sSQL = sSQL & ", [AutoPrintConsignLabel] = " & .AutoPrintConsignLabel
                 sSQL = sSQL & ", [LabelPrinterName] = " & typConnection.dbcConnector.Str2SQL(.LabelPrinterName)
-                'ts036
                 sSQL = sSQL & ", [ItemCommodityID] = " & .ItemCommodityID
                 sSQL = sSQL & ", [PalletCommodityID] = " & .PalletCommodityID
-                'ts114
                 sSQL = sSQL & ", [DeliverySequenceInRun] = " & .DeliverySequenceInRun
-                'TS#211
                 sSQL = sSQL & ", [DocumentCopies] = " & .DocumentCopies
-                'TS#197
                 sSQL = sSQL & ", [StockReturnOnHold] = " & .StockReturnOnHold
 
                 sSQL = sSQL & ", [TradingName] = " & typConnection.dbcConnector.Str2SQL(.TradingName)
@@ -1108,49 +1101,33 @@ Public Class clsDebtor
                 sSQL = sSQL & ", [DelivDocPrintPickFees] = " & .DelivDocPrintPickFees
                 sSQL = sSQL & ", [DelivDocPrintFreightCharges] = " & .DelivDocPrintFreightCharges
                 sSQL = sSQL & ", [DelivDocPrintProductSell] = " & .DelivDocPrintProductSell
-                'TS#041
                 sSQL = sSQL & ", [MinShelfLifePerc] = " & .MinShelfLifePerc
-                'TS#08
                 sSQL = sSQL & ", [ConsignBarcodeFmtID] = " & .ConsignBarcodeFmtID
                 sSQL = sSQL & ", [PromptAddConsignments] = " & .PromptAddConsignments
-                'TS#073
                 sSQL = sSQL & ", [ShowSKUInInvoiceAttachment] = " & .ShowSKUInInvoiceAttachment
-                'TS#033
                 sSQL = sSQL & ", [WMSInvoicePrintingFormatID] = " & .WMSInvoicePrintingFormatID
                 sSQL = sSQL & ", [WMSInvoiceEmailFormatID] = " & .WMSInvoiceEmailFormatID
-                'TS#37
                 sSQL = sSQL & ", [ConsignmentPickupOptionID] = " & .ConsignmentPickupOptionID
-                'TS#34
                 sSQL = sSQL & ", [AttachInvoiceSummary] = " & .AttachInvoiceSummary
                 sSQL = sSQL & ", [StatementOutstandingInvOnly] = " & .StatementOutstandingInvOnly
-                'TS#063
                 sSQL = sSQL & ", [InvoiceParent] = " & .InvoiceParent
                 sSQL = sSQL & ", [FreeStorageDays] = " & .FreeStorageDays
-                'TS#109
                 sSQL = sSQL & ", [MinTrolleyLevel] = " & .MinTrolleyLevel
-                'TS#122
                 sSQL = sSQL & ", [UseDebtorRateOnlyFlag] = " & .UseDebtorRateOnlyFlag
-                'TS#046
                 sSQL = sSQL & ", [SundryFlag] = " & .SundryFlag
-                'TS#139
                 sSQL = sSQL & ", [SupportFeeIncasePerc] = " & .SupportFeeIncasePerc
-                '098.2
                 sSQL = sSQL & ", [ExternalIdentifier] = " & typConnection.dbcConnector.Str2SQL(.ExternalIdentifier)
-                'TS#137
                 sSQL = sSQL & ", [RequireEPGFlag] = " & .RequireEPGFlag
                 sSQL = sSQL & ", [EDIResponseNonImported] = " & .EDIResponseNonImported
                 sSQL = sSQL & ", [AllowConsolidatedPricing] = " & .AllowConsolidatedPricing
                 sSQL = sSQL & ", [FinancedFlag] = " & .FinancedFlag
                 sSQL = sSQL & ", [FinanceBankAccountID] = " & .FinanceBankAccountID
 
-                'TS#136
                 sSQL = sSQL & ", [BillingAccount] = " & typConnection.dbcConnector.Str2SQL(.BillingAccount)
                 sSQL = sSQL & ", [DefaultFileLocation] = " & typConnection.dbcConnector.Str2SQL(.DefaultFileLocation)
 
-                '250924
                 sSQL = sSQL & ", [WMSReferenceNumber] = " & typConnection.dbcConnector.Str2SQL(.WMSReferenceNumber)
                 sSQL = sSQL & ", [TMSReferenceNumber] = " & typConnection.dbcConnector.Str2SQL(.TMSReferenceNumber)
-                '251205
                 sSQL = sSQL & ", [PickupCutOffTime] = " & typConnection.dbcConnector.Date2SQL(.PickupCutOffTime)
 
                 sSQL = sSQL & " WHERE "
@@ -1186,7 +1163,6 @@ Public Class clsDebtor
                 sSQL = sSQL & "  [DebtorNo] = " & typConnection.dbcConnector.Str2SQL(.DebtorNo)
                 sSQL = sSQL & ", [DebtorName] = " & typConnection.dbcConnector.Str2SQL(.DebtorName)
                 sSQL = sSQL & ", [PostalAddressID] = " & .PostalAddressID
-                '45 
                 sSQL = sSQL & ", [PostalBranchID] = " & .PostalBranchID
                 sSQL = sSQL & ", [PostalContactPerson] = " & typConnection.dbcConnector.Str2SQL(.PostalContactPerson)
                 sSQL = sSQL & ", [OperationalAddressID] = " & .OperationalAddressID
@@ -1267,7 +1243,6 @@ Public Class clsDebtor
                         sSQL = sSQL & ", [Logo] = " & sImageName
                     End If
                 End If
-                '91 
                 sSQL = sSQL & ", [UseLogoOnDespatchDoc] = " & .UseLogoOnDespatchDoc
                 ' The full update trims all leading and trailing whitespace, spaces and tabs
                 ' included, not only line breaks.
@@ -1276,24 +1251,19 @@ Public Class clsDebtor
                 sSQL = sSQL & ", [DeliveryRunID] = " & .DeliveryRunID
                 sSQL = sSQL & ", [AltCustomerGroupID] = " & .AltCustomerGroupID
 
-                'TS#016
                 sSQL = sSQL & ", [AutoPrintConsignment] = " & .AutoPrintConsignment
                 sSQL = sSQL & ", [ConsignPrinterName] = " & typConnection.dbcConnector.Str2SQL(.ConsignPrinterName)
                 sSQL = sSQL & ", [AutoPrintConsignLabel] = " & .AutoPrintConsignLabel
                 sSQL = sSQL & ", [LabelPrinterName] = " & typConnection.dbcConnector.Str2SQL(.LabelPrinterName)
-                'ts036
                 sSQL = sSQL & ", [ItemCommodityID] = " & .ItemCommodityID
                 sSQL = sSQL & ", [PalletCommodityID] = " & .PalletCommodityID
-                'ts114
                 sSQL = sSQL & ", [UseLogoDangerousGoodsDoc] = " & .UseLogoDangerousGoodsDoc
                 sSQL = sSQL & ", [CustomMessageDG] = " & typConnection.dbcConnector.Str2SQL(.CustomMessageDG)
                 sSQL = sSQL & ", [UseCustomMessageDG] = " & .UseCustomMessageDG
                 sSQL = sSQL & ", [FixedPricingDate] = " & typConnection.dbcConnector.Date2SQL(.FixedPricingDate)
 
                 sSQL = sSQL & ", [DeliverySequenceInRun] = " & .DeliverySequenceInRun
-                'TS#211
                 sSQL = sSQL & ", [DocumentCopies] = " & .DocumentCopies
-                'TS#197
                 sSQL = sSQL & ", [StockReturnOnHold] = " & .StockReturnOnHold
 
                 sSQL = sSQL & ", [TradingName] = " & typConnection.dbcConnector.Str2SQL(.TradingName)
@@ -1301,49 +1271,33 @@ Public Class clsDebtor
                 sSQL = sSQL & ", [DelivDocPrintPickFees] = " & .DelivDocPrintPickFees
                 sSQL = sSQL & ", [DelivDocPrintFreightCharges] = " & .DelivDocPrintFreightCharges
                 sSQL = sSQL & ", [DelivDocPrintProductSell] = " & .DelivDocPrintProductSell
-                'TS#041
                 sSQL = sSQL & ", [MinShelfLifePerc] = " & .MinShelfLifePerc
-                'TS#08
                 sSQL = sSQL & ", [ConsignBarcodeFmtID] = " & .ConsignBarcodeFmtID
                 sSQL = sSQL & ", [PromptAddConsignments] = " & .PromptAddConsignments
-                'TS#073
                 sSQL = sSQL & ", [ShowSKUInInvoiceAttachment] = " & .ShowSKUInInvoiceAttachment
-                'TS#033
                 sSQL = sSQL & ", [WMSInvoicePrintingFormatID] = " & .WMSInvoicePrintingFormatID
                 sSQL = sSQL & ", [WMSInvoiceEmailFormatID] = " & .WMSInvoiceEmailFormatID
-                'TS#37
                 sSQL = sSQL & ", [ConsignmentPickupOptionID] = " & .ConsignmentPickupOptionID
-                'TS#34
                 sSQL = sSQL & ", [AttachInvoiceSummary] = " & .AttachInvoiceSummary
                 sSQL = sSQL & ", [StatementOutstandingInvOnly] = " & .StatementOutstandingInvOnly
-                'TS#063
                 sSQL = sSQL & ", [InvoiceParent] = " & .InvoiceParent
                 sSQL = sSQL & ", [FreeStorageDays] = " & .FreeStorageDays
-                'TS#109
                 sSQL = sSQL & ", [MinTrolleyLevel] = " & .MinTrolleyLevel
-                'TS#122
                 sSQL = sSQL & ", [UseDebtorRateOnlyFlag] = " & .UseDebtorRateOnlyFlag
-                'TS#046
                 sSQL = sSQL & ", [SundryFlag] = " & .SundryFlag
-                'TS#139
                 sSQL = sSQL & ", [SupportFeeIncasePerc] = " & .SupportFeeIncasePerc
-                '098.2
                 sSQL = sSQL & ", [ExternalIdentifier] = " & typConnection.dbcConnector.Str2SQL(.ExternalIdentifier)
-                'TS#137
                 sSQL = sSQL & ", [RequireEPGFlag] = " & .RequireEPGFlag
                 sSQL = sSQL & ", [EDIResponseNonImported] = " & .EDIResponseNonImported
                 sSQL = sSQL & ", [AllowConsolidatedPricing] = " & .AllowConsolidatedPricing
                 sSQL = sSQL & ", [FinancedFlag] = " & .FinancedFlag
                 sSQL = sSQL & ", [FinanceBankAccountID] = " & .FinanceBankAccountID
 
-                'TS#136
                 sSQL = sSQL & ", [BillingAccount] = " & typConnection.dbcConnector.Str2SQL(.BillingAccount)
                 sSQL = sSQL & ", [DefaultFileLocation] = " & typConnection.dbcConnector.Str2SQL(.DefaultFileLocation)
 
-                '250924
                 sSQL = sSQL & ", [WMSReferenceNumber] = " & typConnection.dbcConnector.Str2SQL(.WMSReferenceNumber)
                 sSQL = sSQL & ", [TMSReferenceNumber] = " & typConnection.dbcConnector.Str2SQL(.TMSReferenceNumber)
-                '251205
                 sSQL = sSQL & ", [PickupCutOffTime] = " & typConnection.dbcConnector.Date2SQL(.PickupCutOffTime)
 
 
@@ -1383,7 +1337,6 @@ Public Class clsDebtor
                 sSQL = sSQL & "  [DebtorNo] "
                 sSQL = sSQL & ", [DebtorName] "
                 sSQL = sSQL & ", [PostalAddressID] "
-                '45
                 sSQL = sSQL & ", [PostalBranchID] "
                 sSQL = sSQL & ", [PostalContactPerson] "
                 sSQL = sSQL & ", [OperationalAddressID] "
@@ -1455,29 +1408,23 @@ Public Class clsDebtor
                 sSQL = sSQL & ", [WeightBasicChargeMethod] "
                 sSQL = sSQL & ", [CompBranch] "
                 sSQL = sSQL & ", [Logo] "
-                '91 
                 sSQL = sSQL & ", [UseLogoOnDespatchDoc] "
                 sSQL = sSQL & ", [DespatchCopyNames] "
                 sSQL = sSQL & ", [OverrideDefaultDespatchCopyNames] "
                 sSQL = sSQL & ", [DeliveryRunID] "
                 sSQL = sSQL & ", [AltCustomerGroupID] "
-                'TS#016
                 sSQL = sSQL & ", [AutoPrintConsignment] "
                 sSQL = sSQL & ", [ConsignPrinterName] "
                 sSQL = sSQL & ", [AutoPrintConsignLabel] "
                 sSQL = sSQL & ", [LabelPrinterName] "
-                'TS#036
                 sSQL = sSQL & ", [ItemCommodityID] "
                 sSQL = sSQL & ", [PalletCommodityID] "
-                'ts114
                 sSQL = sSQL & ", [UseLogoDangerousGoodsDoc] "
                 sSQL = sSQL & ", [CustomMessageDG] "
                 sSQL = sSQL & ", [UseCustomMessageDG] "
                 sSQL = sSQL & ", [FixedPricingDate] "
                 sSQL = sSQL & ", [DeliverySequenceInRun] "
-                'TS#211
                 sSQL = sSQL & ", [DocumentCopies] "
-                'TS#197
                 sSQL = sSQL & ", [StockReturnOnHold] "
 
                 sSQL = sSQL & ", [TradingName] "
@@ -1485,48 +1432,31 @@ Public Class clsDebtor
                 sSQL = sSQL & ", [DelivDocPrintPickFees]  "
                 sSQL = sSQL & ", [DelivDocPrintFreightCharges] "
                 sSQL = sSQL & ", [DelivDocPrintProductSell] "
-                'TS#041
                 sSQL = sSQL & ", [MinShelfLifePerc] "
-                'TS#08
                 sSQL = sSQL & ", [ConsignBarcodeFmtID] "
                 sSQL = sSQL & ", [PromptAddConsignments] "
-                'TS#073
                 sSQL = sSQL & ", [ShowSKUInInvoiceAttachment] "
-                'TS#033
                 sSQL = sSQL & ", [WMSInvoicePrintingFormatID] "
                 sSQL = sSQL & ", [WMSInvoiceEmailFormatID] "
-                'TS#37
                 sSQL = sSQL & ", [ConsignmentPickupOptionID] "
-                'TS#34
                 sSQL = sSQL & ", [AttachInvoiceSummary] "
                 sSQL = sSQL & ", [StatementOutstandingInvOnly] "
-                'TS#063
                 sSQL = sSQL & ", [InvoiceParent] "
                 sSQL = sSQL & ", [FreeStorageDays] "
-                'TS#109
                 sSQL = sSQL & ", [MinTrolleyLevel] "
-                'TS#122
                 sSQL = sSQL & ", [UseDebtorRateOnlyFlag] "
-                'TS#046
                 sSQL = sSQL & ", [SundryFlag] "
-                'TS#139
                 sSQL = sSQL & ", [SupportFeeIncasePerc] "
-                '98.2 
                 sSQL = sSQL & ", [ExternalIdentifier] "
-                'TS#137
                 sSQL = sSQL & ", [RequireEPGFlag] "
                 sSQL = sSQL & ", [EDIResponseNonImported] "
                 sSQL = sSQL & ", [AllowConsolidatedPricing] "
-                'TS#166
                 sSQL = sSQL & ", [FinancedFlag] "
                 sSQL = sSQL & ", [FinanceBankAccountID] "
-                'TS#136
                 sSQL = sSQL & ", [BillingAccount] "
                 sSQL = sSQL & ", [DefaultFileLocation] "
-                '250924
                 sSQL = sSQL & ", [WMSReferenceNumber] "
                 sSQL = sSQL & ", [TMSReferenceNumber] "
-                '251205
                 sSQL = sSQL & ", [PickupCutOffTime] "
                 sSQL = sSQL & " ) "
                 sSQL = sSQL & " VALUES "
@@ -1621,23 +1551,18 @@ Public Class clsDebtor
                 sSQL = sSQL & ", " & .OverrideDefaultDespatchCopyNames
                 sSQL = sSQL & ", " & .DeliveryRunID
                 sSQL = sSQL & ", " & .AltCustomerGroupID
-                'TS#016
                 sSQL = sSQL & ", " & .AutoPrintConsignment
                 sSQL = sSQL & ", " & typConnection.dbcConnector.Str2SQL(.ConsignPrinterName)
                 sSQL = sSQL & ", " & .AutoPrintConsignLabel
                 sSQL = sSQL & ", " & typConnection.dbcConnector.Str2SQL(.LabelPrinterName)
-                'TS#036
                 sSQL = sSQL & ", " & .ItemCommodityID
                 sSQL = sSQL & ", " & .PalletCommodityID
-                'ts114
                 sSQL = sSQL & ", " & .UseLogoDangerousGoodsDoc
                 sSQL = sSQL & ", " & typConnection.dbcConnector.Str2SQL(.CustomMessageDG)
                 sSQL = sSQL & ", " & .UseCustomMessageDG
                 sSQL = sSQL & ", " & typConnection.dbcConnector.Date2SQL(.FixedPricingDate)
                 sSQL = sSQL & ", " & .DeliverySequenceInRun
-                'TS#211
                 sSQL = sSQL & ", " & .DocumentCopies
-                'TS#197
                 sSQL = sSQL & ", " & .StockReturnOnHold
 
                 sSQL = sSQL & ", " & typConnection.dbcConnector.Str2SQL(.TradingName)
@@ -1645,48 +1570,32 @@ Public Class clsDebtor
                 sSQL = sSQL & ", " & .DelivDocPrintPickFees
                 sSQL = sSQL & ", " & .DelivDocPrintFreightCharges
                 sSQL = sSQL & ", " & .DelivDocPrintProductSell
-                'TS#041
                 sSQL = sSQL & ", " & .MinShelfLifePerc
-                'TS#08
                 sSQL = sSQL & ", " & .ConsignBarcodeFmtID
                 sSQL = sSQL & ", " & .PromptAddConsignments
-                'TS#073
                 sSQL = sSQL & ", " & .ShowSKUInInvoiceAttachment
-                'TS#033
                 sSQL = sSQL & ", " & .WMSInvoicePrintingFormatID
                 sSQL = sSQL & ", " & .WMSInvoiceEmailFormatID
-                'TS#37
                 sSQL = sSQL & ", " & .ConsignmentPickupOptionID
-                'TS#34
                 sSQL = sSQL & ", " & .AttachInvoiceSummary
                 sSQL = sSQL & ", " & .StatementOutstandingInvOnly
-                'TS#063
                 sSQL = sSQL & ", " & .InvoiceParent
                 sSQL = sSQL & ", " & .FreeStorageDays
-                'TS#109
                 sSQL = sSQL & ", " & .MinTrolleyLevel
-                'TS#122
                 sSQL = sSQL & ", " & .UseDebtorRateOnlyFlag
-                'TS#046
                 sSQL = sSQL & ", " & .SundryFlag
-                'TS#139
                 sSQL = sSQL & ", " & .SupportFeeIncasePerc
-                '98.2 
                 sSQL = sSQL & ", " & typConnection.dbcConnector.Str2SQL(.ExternalIdentifier)
-                'TS#137
                 sSQL = sSQL & ", " & .RequireEPGFlag
                 sSQL = sSQL & ", " & .EDIResponseNonImported
                 sSQL = sSQL & ", " & .AllowConsolidatedPricing
-                'TS#166
                 sSQL = sSQL & ", " & .FinancedFlag
                 sSQL = sSQL & ", " & .FinanceBankAccountID
 
                 sSQL = sSQL & ", " & typConnection.dbcConnector.Str2SQL(.BillingAccount)
                 sSQL = sSQL & ", " & typConnection.dbcConnector.Str2SQL(.DefaultFileLocation)
-                '250924
                 sSQL = sSQL & ", " & typConnection.dbcConnector.Str2SQL(.WMSReferenceNumber)
                 sSQL = sSQL & ", " & typConnection.dbcConnector.Str2SQL(.TMSReferenceNumber)
-                '251205
                 sSQL = sSQL & ", " & typConnection.dbcConnector.Date2SQL(.PickupCutOffTime)
 
                 sSQL = sSQL & " ) "
@@ -1801,30 +1710,24 @@ Public Class clsDebtor
             If bGetLogo Then
                 sSQL = sSQL & ", [Logo] "
             End If
-            '91 
             sSQL = sSQL & ", [UseLogoOnDespatchDoc] "
             sSQL = sSQL & ", [DespatchCopyNames] "
             sSQL = sSQL & ", [OverrideDefaultDespatchCopyNames] "
             '208 change TripID to DeliveryRunID
             sSQL = sSQL & ", [DeliveryRunID] "
             sSQL = sSQL & ", [AltCustomerGroupID] "
-            'ts016
             sSQL = sSQL & ", [Debtor].[AutoPrintConsignment] "
             sSQL = sSQL & ", [Debtor].[ConsignPrinterName] "
             sSQL = sSQL & ", [Debtor].[AutoPrintConsignLabel] "
             sSQL = sSQL & ", [Debtor].[LabelPrinterName] "
-            'ts036
             sSQL = sSQL & ", [Debtor].[ItemCommodityID] "
             sSQL = sSQL & ", [Debtor].[PalletCommodityID] "
-            'ts114
             sSQL = sSQL & ", [Debtor].[UseLogoDangerousGoodsDoc] "
             sSQL = sSQL & ", [Debtor].[CustomMessageDG] "
             sSQL = sSQL & ", [Debtor].[UseCustomMessageDG] "
             sSQL = sSQL & ", [Debtor].[FixedPricingDate] "
             sSQL = sSQL & ", [Debtor].[DeliverySequenceInRun] "
-            'TS#211
             sSQL = sSQL & ", [Debtor].[DocumentCopies] "
-            'TS#197
             sSQL = sSQL & ", [Debtor].[StockReturnOnHold] "
 
             sSQL = sSQL & ", [Debtor].[TradingName] "
@@ -1832,48 +1735,31 @@ Public Class clsDebtor
             sSQL = sSQL & ", [Debtor].[DelivDocPrintPickFees] "
             sSQL = sSQL & ", [Debtor].[DelivDocPrintFreightCharges] "
             sSQL = sSQL & ", [Debtor].[DelivDocPrintProductSell] "
-            'TS#041
             sSQL = sSQL & ", [Debtor].[MinShelfLifePerc] "
-            'TS#085
             sSQL = sSQL & ", [Debtor].[ConsignBarcodeFmtID] "
             sSQL = sSQL & ", [Debtor].[PromptAddConsignments] "
-            'TS#073
             sSQL = sSQL & ", [Debtor].[ShowSKUInInvoiceAttachment] "
-            'TS#033
             sSQL = sSQL & ", [WMSInvoicePrintingFormatID] "
             sSQL = sSQL & ", [WMSInvoiceEmailFormatID] "
-            'TS#37
             sSQL = sSQL & ", [ConsignmentPickupOptionID] "
-            'TS#34
             sSQL = sSQL & ", [AttachInvoiceSummary] "
             sSQL = sSQL & ", [StatementOutstandingInvOnly] "
-            'TS#063
             sSQL = sSQL & ", [InvoiceParent] "
             sSQL = sSQL & ", [FreeStorageDays] "
-            'TS#109
             sSQL = sSQL & ", [MinTrolleyLevel] "
-            'TS#122
             sSQL = sSQL & ", [UseDebtorRateOnlyFlag] "
-            'TS#046
             sSQL = sSQL & ", [SundryFlag] "
-            'TS#139
             sSQL = sSQL & ", [SupportFeeIncasePerc] "
-            '098.2
             sSQL = sSQL & ", [ExternalIdentifier] "
-            'TS#137
             sSQL = sSQL & ", [RequireEPGFlag] "
             sSQL = sSQL & ", [EDIResponseNonImported] "
             sSQL = sSQL & ", [AllowConsolidatedPricing] "
-            'TS#166
             sSQL = sSQL & ", [FinancedFlag] "
             sSQL = sSQL & ", [FinanceBankAccountID] "
-            'TS#136
             sSQL = sSQL & ", [DefaultFileLocation] "
             sSQL = sSQL & ", [BillingAccount] "
-            '250924
             sSQL = sSQL & ", [WMSReferenceNumber] "
             sSQL = sSQL & ", [TMSReferenceNumber] "
-            '251205
             sSQL = sSQL & ", [PickupCutOffTime] "
             sSQL = sSQL & " FROM [Debtor] "
             sSQL = sSQL & " LEFT JOIN [Debtor_ML] ON [Debtor_ML].[DebtorID] = [Debtor].[ID] "
@@ -2116,7 +2002,6 @@ Public Class clsDebtor
     '* Get Debtor Logo
     '*
     '********************************************************************************
-    '190
     Public Shared Function GetDebtorLogo(ByVal iDebtorID As Integer,
                                     ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars) As Image
 
