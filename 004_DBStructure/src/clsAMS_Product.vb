@@ -90,7 +90,7 @@ Public Class clsAMS_Product
             ' translation write also undoes the base row change.
             typConnection.dbcConnector.BeginTransaction()
 
-            'Ticket #26347 ML changes
+            'ML changes
             If sysInfo.MultiLingualDisplayOnly Or (typConnection.chlHandler.Language.DefaultLanguageID = typConnection.chlHandler.Language.CurrentLanguageID) Then
                 ' The full update writes Code, Description, Manufacturer, Brand and Model into
                 ' AMS_Product. This is used when multilingual text is display-only, or when the
@@ -415,7 +415,6 @@ Public Class clsAMS_Product
         End Try
         Return typReturn
     End Function
-    'Ticket #28357
     ''' <summary>
     ''' Checks if AMS_Product already exists
     ''' </summary>
@@ -514,7 +513,6 @@ Public Class clsAMS_Product
         End Try
         Return False
     End Function
-    'Ticket#26738 - Asset No. Prefix
     ''' <summary>
     ''' Gets AMS_Product prefix corresponding to AMS_ProductID
     ''' </summary>

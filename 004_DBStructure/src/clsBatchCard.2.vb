@@ -85,9 +85,8 @@ Partial Public Class clsBatchCard
                     decRemainingQty = decFormulaQty Mod decCapacityBatchQty
 
                     clsCommonFunctions.DebugWriteline(decRemainingQty.ToString)
-                    '#Bug 10165
                     decQty = decFormulaQty Mod decCapacityBatchQty
-                    '#bug 10882 -- make sure that the number is within 0.1 of a number to require another batch.
+                    'make sure that the number is within 0.1 of a number to require another batch.
                     If decQty > decCapacityBatchQty / 2 And decQty > 1 Then
                         decQty = decCapacityBatchQty - decQty
                     End If
@@ -105,7 +104,6 @@ Partial Public Class clsBatchCard
                         iBatchCount = iBatchCount + 1
                     End If
 
-                    '#Bug 10165
                     'The Qty of each batch must be the totalformulaline Qty divided by the number of batches
                     decQty = decFormulaQty / iBatchCount
 
@@ -496,7 +494,7 @@ Partial Public Class clsBatchCard
             'the special parts list is not available to be picked, so add them on to the lines
             AddExtraMaterials(typBatchCard, dtvBatchCardLines, typConnection)
 
-            'Bug 12317 - Format the quantities to 6dp before subtraction of the picked qty
+            'Format the quantities to 6dp before subtraction of the picked qty
             Dim dsPartsUsed As DataSet
 
             For iRowindex = 0 To dtvBatchCardLines.Count - 1
@@ -586,7 +584,6 @@ Partial Public Class clsBatchCard
                 'Fault 5273
                 'set delete to yes if needs removing upon update
 
-                'Bug 8453
                 'give the outstanding qty as the qty here
                 'otherwise repercussions elsewhere.
                 If dtvOutStanding(iCount)("Quantity") = 0 Then

@@ -42,7 +42,6 @@ Public Class clsBatchCardLoadSeq
             If Not IsDBNull(rwwRowView.Item("LastUpdated")) Then typCriteria.LastUpdated = rwwRowView.Item("LastUpdated")
             typCriteria.LastUserID = Val(rwwRowView.Item("LastUserID").ToString)
 
-            'AA-2094 V285
             If dtvDataView.Table.Columns.Contains("OrigSeqUsedQty") Then
                 ' OrigSeqUsedQty is not in the column list built by GetSQL_VALLATRO_BatchCardLoadSeq.
                 ' It is only filled when the view comes from a query that selects it, and the
@@ -168,7 +167,7 @@ Public Class clsBatchCardLoadSeq
 
             sSQL = sSQL & ", [LastUserID] "
             sSQL = sSQL & " ) "
-            'MR-1477 18/02/14 added ReadyToLoad field
+            'added ReadyToLoad field
             sSQL = sSQL & " VALUES "
             sSQL = sSQL & " ( "
             sSQL = sSQL & "  " & typCriteria.BatchCardPartsUsedID & ""

@@ -461,7 +461,7 @@ Partial Public Class clsCommonFunctions
     End Function
 #End Region
 
-    ''moved from clsCommonEDI.vb BR-28022
+    ''moved from clsCommonEDI.vb
 #Region "EDI"
 
     'This function updates the EDI_ProcessingLog table

@@ -289,7 +289,7 @@ Partial Public Class clsConsignment
             'This pickupdeliveryarea id would correspond to the Pickup Depot if object was a sender and
             'Receiver Depot if object was a receiver.
             '18/Dec/02 - passing customer_id, instead of sender/receiver ID for '1970 bug
-            '21/jan/03 - Fixed bug 2409, by only updating with debtor override if a value is found
+            '21/jan/03 - only updating with debtor override if a value is found
             typPostcodeToDeliveryArea = clsPostcodeToDeliveryArea.GetPostCodeToDeliveryArea_Customer(typSenderReceiver.Address.Suburb, typSenderReceiver.Address.Postcode, typConsignment.DebtorID, typConsignment.Customer.CustomGroupID, typConnection, False)
             '16/Jul/03 - Changed the pref check to operate differently when not set to AU, i.e. SA. (Changed to odd 'NOT = yes' conditoon).
             If (clsClientPreferences.GetClientPrefDefaultID("DEFAULT_SENDER_RECEIVER_AREA", typConnection) <> clsYesNoVar.No(typConnection)) And (Not typPostcodeToDeliveryArea Is Nothing) Then

@@ -55,7 +55,7 @@ Public Class clsConsignmentPricing
         Return bReturn
     End Function
 
-    ' BTRACK-424 Calling pricing procedure from calculate fuel surcharge script. We required the price invoice script to be calculated so that correct fuel surchage is showing.
+    ' Calling pricing procedure from calculate fuel surcharge script. We required the price invoice script to be calculated so that correct fuel surchage is showing.
     Public Overridable Function CalculateID(ByVal lConsignmentID As Long) As Boolean
         Dim bReturn As Boolean = False
         Try

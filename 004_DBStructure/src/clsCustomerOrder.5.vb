@@ -181,7 +181,7 @@ Partial Public Class clsCustomerOrder
                 strSQL = strSQL & " WHERE CustomerOrderID = " & lCustomerOrderID & vbNewLine
 
                 'Remove batch lines
-                'FA-301 - not to remove lines without batches
+                'not to remove lines without batches
                 strSQL = strSQL & " DELETE CustomerOrderBatchDetail FROM CustomerOrderBatchDetail "
                 strSQL = strSQL & " LEFT JOIN WMS_ProdWHBatch ON WMS_ProdWHBatch.ID = CustomerOrderBatchDetail.SerialBatchID "
                 strSQL = strSQL & " WHERE ((CustomerOrderBatchDetail.GradeID = 0 and CustomerOrderBatchDetail.SerialBatchID = 0) OR QtyOrdered = 0 "

@@ -31,7 +31,7 @@ Partial Public Class clsCustomerOrder
                 .DocumentStorageCatID = CLng(clsParamVar.GetNumericValue(typConnection, "DOCUMENT_STORAGE_CATEGORY", ReturnTypes.ID, "CO_TPI", ReturnTypes.ID, False, False))
                 .DueDateText = ""
 
-                'TKT-0185906127 - Check client preference to store data in the Header Note oe the Footer.
+                'Check client preference to store data in the Header Note oe the Footer.
                 If clsClientPreferences.GetClientPrefDefaultID("ALT_TPIPRINTFORMAT_CSV", typConnection) = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.ID) Then
                     .HeaderNote = typConnection.chlHandler.GetMLMessage("clsProcessCustomerOrder_TPIHeaderNote")
                     .FooterNote = typConnection.chlHandler.GetMLMessage("clsProcessCustomerOrder_TPIFooterNote", typCustomerOrder.JobReference)

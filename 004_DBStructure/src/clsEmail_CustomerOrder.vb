@@ -137,7 +137,6 @@ Public Class clsEmail_CustomerOrder
                 GoTo CreateEmailException
             End If
 
-            '#23451
             ' Get the Document "Senders Email Address"
             bProceed = clsEmailDocumentTemplate.GetDocumentSendersEmailAddress(typEmailTemplate, typEmailLogLine.RefID, typConnection)
             ' The returned template object should contain the new sender email address; if not, make it

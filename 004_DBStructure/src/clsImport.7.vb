@@ -12,13 +12,12 @@ Imports Newtonsoft.Json
 Partial Public Class clsImport
     Implements IDisposable
 
-    'Defect 3600
 
 #Region "Process sort data (preview)"
 
     ' Revision:************************************************************************************
     ' CAB:        ???                                                            Date: 08-12-2021
-    ' Comments:   Defect #3154: Migrate 'Import Creditor Invoice' & 'Import Journals' 
+    ' Comments:   Migrate 'Import Creditor Invoice' & 'Import Journals'
     '             into Import Utility 
     ' Revision:************************************************************************************
 
@@ -69,9 +68,7 @@ Partial Public Class clsImport
 
             ProgressReset(_dtImportedData.Rows.Count)
 
-            '' Defect: 4246
             Dim GL_Format As Integer = Convert.ToInt32(clsParamVar.GetNumericValue(_typConnection, "GL_FORMATS", ReturnTypes.Code, "GL_FORMAT", ReturnTypes.NumField1, False, False))
-            '' Defect: 4246
 
             For Each row As DataRow In _dtImportedData.Rows
                 Dim dNumber As Decimal = 0.0
@@ -97,7 +94,6 @@ Partial Public Class clsImport
                     AppendErrorDescColumn(row, "Invoice Date '" & row("Invoice Date") & "' not parsed")
                 End If
 
-                'Defect 4654  13 Jan 2011
                 '' Optional column
                 If _dtImportedData.Columns.Contains("Due Date") AndAlso row("Due Date").ToString() <> "" Then
                     ' Only the zero-padded day and month form is offered for Due Date.
@@ -107,7 +103,6 @@ Partial Public Class clsImport
                         AppendErrorDescColumn(row, "Invoice Due Date '" & row("Due Date") & "' not parsed")
                     End If
                 End If
-                'Defect 4654    
 
                 If _dtImportedData.Columns.Contains("BAS Category") AndAlso (row("BAS Category").ToString() <> "") Then
                     _dtvParamBASCategory.RowFilter = " Code = " & _typConnection.dbcConnector.Str2RowFilter(row("BAS Category").ToString().Trim())

@@ -323,7 +323,7 @@ Partial Public Class clsNewPricingCodeVariables
                 End With
                 arrTB_GridColumnInfoTypes.Add(clsCol.GridInfo)
             End If
-            '#JIRA 807# - 6/Nov/2019 - Added toggle to show or hide price preview comments
+            'Added toggle to show or hide price preview comments
             If clsClientPreferences.GetClientPrefDefaultID("SHOW_PRICING_COMMENTS", _typConnection) = clsYesNoVar.Yes(_typConnection) Then
                 ' Added only when the SHOW_PRICING_COMMENTS client preference matches the Yes
                 ' value.
@@ -335,7 +335,6 @@ Partial Public Class clsNewPricingCodeVariables
                 End With
                 arrTB_GridColumnInfoTypes.Add(clsCommentsCol.GridInfo)
             End If
-            '#End of JIRA 807#
         Catch ex As Exception
             _typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, ex, vbCritical)
         End Try
@@ -671,7 +670,7 @@ Partial Public Class clsNewPricingCodeVariables
                 ' - changed below to OriginalChargeZoneID as CurrentChargeZone_ID will have been cleared later in this function.
                 Dim typOriginalChargeZone = clsTransportPricing_ChargeZone_Cache.GetChargeZone(OriginalChargeZoneID, _typConnection)
 
-                'API-620: Change to ReciprocalChargeZone code to be attempted first using the Areas, If no match, then try the current Depots again in Reverse
+                'Change to ReciprocalChargeZone code to be attempted first using the Areas, If no match, then try the current Depots again in Reverse
                 If typOriginalChargeZone.FromDeliveryZoneID > 0 And typOriginalChargeZone.ToDeliveryZoneID > 0 _
                         And SenderAreaID > 0 And ReceiverAreaID > 0 Then
                     ' The areas are passed reversed, receiver first, and the lookup is filtered by

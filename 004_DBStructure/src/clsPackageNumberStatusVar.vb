@@ -5,7 +5,7 @@ Imports DBConnector
 Imports CommonLibrary
 
 Public Class clsPackageNumberStatusVar
-   ''LKTO-162 Creation of Global Variables depending on the Data in the Database
+   ''Creation of Global Variables depending on the Data in the Database
 #Region "Variables"
    ''' <summary>
    ''' Loaded once and shared by every caller. Each lookup changes RowFilter on this same view, so a

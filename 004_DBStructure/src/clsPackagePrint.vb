@@ -82,7 +82,7 @@ Public Class clsPackagePrint
             ' just added.
             lstPackageNumbersFromDB.Add(clsPackageNumber.GetWMS_PackageNumber(lstPackagesFromDB(iRecordNo).PackageNumberID, typConnection, False))
 
-            ' ''LKTO-162 Formats are now names of the PackageNumberFormats 
+            ' ''Formats are now names of the PackageNumberFormats
             If lstPackageNumbersFromDB(iRecordNo).PrefixID > 0 Then
 
                ' NumField3 of the prefix row points at an ALTERNATE_PALLET_LABEL_FORMAT entry,
@@ -92,7 +92,7 @@ Public Class clsPackagePrint
                If PrefixID > 0 Then
                   FormatName = typConnection.prmParameters.GetParamClass("ALTERNATE_PALLET_LABEL_FORMAT", PrefixID).TextField1
 
-                  ''LKTO-162 Filling the dictionary 
+                  ''Filling the dictionary
                   If dctTempFormatNums.Any(Function(pFormatName) pFormatName.Key = FormatName) Then
                      dctTempFormatNums(FormatName).Add(PackageID)
                   Else
@@ -242,7 +242,7 @@ Public Class clsPackagePrint
          dtsPrintData = New DataSet
          Dim htbInput As Hashtable = New Hashtable()
          Dim sPackageIDs As String = ""
-         'ETW-675 add filter to query on WMS_package
+         'add filter to query on WMS_package
          For inx As Integer = 0 To lstPackages.Count - 1
             If inx > 0 Then
                sPackageIDs &= ", "
@@ -339,7 +339,7 @@ Public Class clsPackagePrint
          hstImages("BARCODE" & iRow) = clsBarCodeInfo.GetBarCodeImage("PACKAGE_LABEL", dtsPrintData.Tables(0).Rows(iRow).Item("BarCode"), typConnection, bIsShippingLabel)
          hstImages("ALT_BARCODE" & iRow) = clsBarCodeInfo.GetBarCodeImage("PACKAGE_ALT_LABEL", dtsPrintData.Tables(0).Rows(iRow).Item("BarCode"), typConnection, bIsShippingLabel)
 
-         'ETWQA-16 the barcode is needed in a specific format, so a concatenated barcode image is created as well
+         'the barcode is needed in a specific format, so a concatenated barcode image is created as well
          If dtsPrintData.Tables(0).Columns.Contains("ConcatBarCode") Then
             hstImages("CONCATBARCODE" & iRow) = clsBarCodeInfo.GetBarCodeImage("PACKAGE_PROD_LABEL", dtsPrintData.Tables(0).Rows(iRow).Item("ConcatBarCode").ToString, typConnection, True)
             hstImages("ALT_CONCATBARCODE" & iRow) = clsBarCodeInfo.GetBarCodeImage("PACKAGE_ALT_PROD_LABEL", dtsPrintData.Tables(0).Rows(iRow).Item("ConcatBarCode").ToString, typConnection, True)

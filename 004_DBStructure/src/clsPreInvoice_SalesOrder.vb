@@ -42,7 +42,7 @@ Public Class clsPreInvoice_SalesOrder
             Dim i, j, lLineCount As Integer
             Dim lTotalExciseAmount As Decimal = 0
             Dim typSublines As New cls_FMS_InvoiceSublines
-            Dim sPackDesc As String = "" 'POR-112
+            Dim sPackDesc As String = ""
 
             Call clsCZone.GetDetails(typSalesOrder.ChargeZoneID, sChargeCode, sChargeDesc, "", "", eSearchField.BooleanField1, typConnection.chlHandler)
 
@@ -61,7 +61,7 @@ Public Class clsPreInvoice_SalesOrder
                 .CustContact = typSalesOrder.Customer.OperationalContactPerson
                 .CustAddrID = typSalesOrder.Customer.PostalAddressID
                 .ReceiverID = typSalesOrder.DestinationID
-                .ReceiverAddrID = typSalesOrder.DestinationAddressID 'FYI-3052 - shadow copy of delivery address from order to stop changes to delivery address from changing invoices generated but not posted
+                .ReceiverAddrID = typSalesOrder.DestinationAddressID 'shadow copy of delivery address from order to stop changes to delivery address from changing invoices generated but not posted
                 .ReceiverCode = Microsoft.VisualBasic.Left(typSalesOrder.DestinationName, 50)
                 .TotalAmount = CDec(typSalesOrder.TotalAmount)
                 .TotalTax = CDec(typSalesOrder.Tax)
@@ -70,7 +70,7 @@ Public Class clsPreInvoice_SalesOrder
                 .ConsolidateInv = YesNoType.eNo
                 .Notes = typSalesOrder.Notes
 
-                'Added LanguageID (FYI-310 Standard Invoice Translation)
+                'Added LanguageID
                 .LanguageID = typConnection.chlHandler.Language.CurrentLanguageID
 
                 If typSalesOrder.IsCreditNote Then
@@ -93,7 +93,7 @@ Public Class clsPreInvoice_SalesOrder
 
 
                 .TextField11 = Microsoft.VisualBasic.Left(typSalesOrder.Instructions, 500)
-                .TextField13 = typSalesOrder.CustomerReference ' FYI-1889 (for pickpack)
+                .TextField13 = typSalesOrder.CustomerReference ' (for pickpack)
 
                 'For Integration with Third-party
                 .NumField1 = typSalesOrder.ID
@@ -135,7 +135,7 @@ Public Class clsPreInvoice_SalesOrder
 
                         typInvoiceHeader.InvoiceLines(lLineCount) = New cls_FMS_InvoiceLines
                         typInvoiceHeader.InvoiceLines(lLineCount).TextField1 = ._ProductCode
-                        typInvoiceHeader.InvoiceLines(lLineCount).TextField2 = Microsoft.VisualBasic.Left(._ProductDesc, 100) 'FYI-276
+                        typInvoiceHeader.InvoiceLines(lLineCount).TextField2 = Microsoft.VisualBasic.Left(._ProductDesc, 100)
                         typInvoiceHeader.InvoiceLines(lLineCount).TextField3 = ._ProductUOMCode
 
                         typInvoiceHeader.InvoiceLines(lLineCount).TextField4 = .LineNumber
@@ -146,7 +146,6 @@ Public Class clsPreInvoice_SalesOrder
                             typInvoiceHeader.InvoiceLines(lLineCount).TextField5 = ""
                         End If
                         If ._PackSize <> 0 Then
-                            'POR-112
                             sPackDesc = CStr(Mod_GlobalVariables.gcmlFunction.RoundNumber(.QtyShipped / ._PackSize, -1)) & " x "
                             sPackDesc += CStr(._PackSize) & " " & ._ProductUOMCode
                             typInvoiceHeader.InvoiceLines(lLineCount).TextField6 = sPackDesc

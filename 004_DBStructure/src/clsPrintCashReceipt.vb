@@ -574,7 +574,7 @@ Public Class clsPrintCashReceipt : Implements IDisposable
                         ' The percentage applies to the gross amount, so the discount is worked
                         ' back from the amount received. For example, 90 received at 10 percent
                         ' gives 90 / 0.9 - 90 = 10.
-                        ._SettlementDiscountAmount = gcmlFunction.RoundNumber(Convert.ToDouble(.TotalAmount) / (1 - (.SettlementDiscount / 100)) - Convert.ToDouble(.TotalAmount), -1) 'COR-901 consider percentage discount
+                        ._SettlementDiscountAmount = gcmlFunction.RoundNumber(Convert.ToDouble(.TotalAmount) / (1 - (.SettlementDiscount / 100)) - Convert.ToDouble(.TotalAmount), -1) 'consider percentage discount
                         sSettDisc = "(" & _typConnection.mlpProcessor.FormatNumber(_typCashReceipt.SettlementDiscount, clsFormat.FormatNumericValue("CASHRECEIPT_SETT_DISC", _typConnection, "Decimal")) & "%) "
                         stbPart.Replace("%SettDiscount%", HttpUtility.HtmlEncode(sSettDisc))
                         stbPart.Replace("%SettDiscountAmt%", HttpUtility.HtmlEncode(_typConnection.mlpProcessor.FormatNumber(_typCashReceipt._SettlementDiscountAmount, clsFormat.FormatNumericValue("CASHRECEIPT_SETT_DISC_AMT", _typConnection, "Currency"))))
@@ -636,7 +636,7 @@ Public Class clsPrintCashReceipt : Implements IDisposable
                     stbPart.Replace("%Currency%", HttpUtility.HtmlEncode(""))
                 Else
                     If _typCashReceipt.IsPercentageDiscount = YesNoType.YES Then
-                        ._SettlementDiscountAmount = gcmlFunction.RoundNumber(Convert.ToDouble(.TotalAmount) / (1 - (.SettlementDiscount / 100)) - Convert.ToDouble(.TotalAmount), -1) 'COR-901 consider percentage discount
+                        ._SettlementDiscountAmount = gcmlFunction.RoundNumber(Convert.ToDouble(.TotalAmount) / (1 - (.SettlementDiscount / 100)) - Convert.ToDouble(.TotalAmount), -1) 'consider percentage discount
                         sSettDisc = "(" & _typConnection.mlpProcessor.FormatNumber(_typCashReceipt.SettlementDiscount, clsFormat.FormatNumericValue("CASHRECEIPT_SETT_DISC", _typConnection, "Decimal")) & "%) "
                         stbPart.Replace("%SettDiscount%", HttpUtility.HtmlEncode(sSettDisc))
                         stbPart.Replace("%SettDiscountAmt%", HttpUtility.HtmlEncode(_typConnection.mlpProcessor.FormatNumber(_typCashReceipt._SettlementDiscountAmount, clsFormat.FormatNumericValue("CASHRECEIPT_SETT_DISC_AMT", _typConnection, "Currency"))))

@@ -250,7 +250,7 @@ NoRecords:
                 typNotification.SuspendedFlag = LANTAVIA.Enums.YesNoType.Yes
             End If
 
-            ' #13089 use first event setup if there are multiple recipients (i.e. only if we cannot export by email)
+            ' use first event setup if there are multiple recipients (i.e. only if we cannot export by email)
             '   otherwise send to full recipient list via email
             ' if on the second setup, then exit after processing it (have managed to mail the recipient)
             Dim bSecondExportByEmail As Boolean = False
@@ -262,7 +262,7 @@ NoRecords:
 
                 If bSecondExportByEmail Then Exit For
 
-                ' #18427 filter by debtor and SR values
+                ' filter by debtor and SR values
                 Dim strCriteria As String = $" WHERE EventTypeID = {typEvent.EventTypeID} AND DataTypeID = {typNotification.NotificationDataTypeID} AND DeliveryTypeID = {typNotification.NotificationDeliveryTypeID} And [Active]=1 AND TemplateID = 0 "
                 If typNotificationRecipient.DebtorID > 0 Then strCriteria &= $" AND DebtorID = {typNotificationRecipient.DebtorID}"
                 If typNotificationRecipient.SenderReceiverID > 0 Then strCriteria &= $" AND SenderReceiverID = {typNotificationRecipient.SenderReceiverID}"

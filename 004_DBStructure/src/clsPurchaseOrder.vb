@@ -30,7 +30,7 @@ Partial Public Class clsPurchaseOrder
 
         Try
             With typPurchaseOrder
-                'SC-6460 - Buy exchange rate originally set.
+                'Buy exchange rate originally set.
                 .BuyExchangeRateOrig = .BuyExchangeRate
                 ' The insert always overwrites the original rate and currency with the current
                 ' ones, and it does so on the caller's entity, so the object passed in keeps these
@@ -40,7 +40,6 @@ Partial Public Class clsPurchaseOrder
                 ' Build the INSERT string
                 sSQLCommand = " INSERT INTO [PurchaseOrder] "
                 sSQLCommand &= " ( "
-                'SC-6544
                 If sOrderNo > "" Then
                     ' Column and value lists are matched by position. This condition must stay the
                     ' same as the one in the VALUES part. Otherwise every later value lands in the
@@ -79,7 +78,6 @@ Partial Public Class clsPurchaseOrder
                 sSQLCommand &= ", [CurrencyID] "
                 sSQLCommand &= ", [BuyExchangeRate] "
                 sSQLCommand &= ", [BuyExchangeRateOrig] "
-                'SC-6966
                 sSQLCommand &= ", OrigCurrencyID "
                 sSQLCommand &= ", [StatusID] "
                 sSQLCommand &= ", [FinancialStatusID] "
@@ -123,11 +121,10 @@ Partial Public Class clsPurchaseOrder
                     ' to its table default.
                     sSQLCommand &= ", [ActualReceiptDate] "
                 End If
-                sSQLCommand &= ", [StockReportedFlag] " 'SC-8177 / SC-7680
+                sSQLCommand &= ", [StockReportedFlag] "
                 sSQLCommand &= " ) "
                 sSQLCommand &= " VALUES "
                 sSQLCommand &= " ( "
-                'SC-6544
                 If sOrderNo > "" Then
                     ' This has to stay in step with the OrderNo column added above.
                     sSQLCommand &= typConnection.dbcConnector.Str2SQL(sOrderNo) & "  , "
@@ -164,7 +161,6 @@ Partial Public Class clsPurchaseOrder
                 sSQLCommand &= ", " & .CurrencyID
                 sSQLCommand &= ", " & .BuyExchangeRate
                 sSQLCommand &= ", " & .BuyExchangeRateOrig
-                'SC-6966
                 sSQLCommand &= ", " & .OrigCurrencyID
                 sSQLCommand &= ", " & .StatusID
                 sSQLCommand &= ", " & .FinancialStatusID
@@ -216,7 +212,7 @@ Partial Public Class clsPurchaseOrder
                         sSQLCommand &= ", " & typConnection.dbcConnector.Date2SQL(clsCommonFunctions.DateEndofDay(.ReceiptDate, typConnection))
                     End If
                 End If
-                sSQLCommand &= ", " & CInt(.StockReportedFlag) 'SC-8177 / SC-7680
+                sSQLCommand &= ", " & CInt(.StockReportedFlag)
                 sSQLCommand &= " ) "
             End With
         Catch ex As Exception
@@ -240,7 +236,7 @@ Partial Public Class clsPurchaseOrder
 
         Try
             With typPurchaseOrder
-                'SC-6460 - Buy exchange rate originally set.
+                'Buy exchange rate originally set.
                 If .BuyExchangeRateOrig = 0 Or .OrigCurrencyID = 0 Then
                     .BuyExchangeRateOrig = .BuyExchangeRate
                     .OrigCurrencyID = .CurrencyID
@@ -327,7 +323,7 @@ Partial Public Class clsPurchaseOrder
                         sSQLCommand &= ", [ActualReceiptDate] = " & typConnection.dbcConnector.Date2SQL(clsCommonFunctions.DateEndofDay((.ReceiptDate), typConnection))
                     End If
                 End If
-                sSQLCommand &= ", [StockReportedFlag] = " & CInt(.StockReportedFlag) 'SC-8177 / SC-7680
+                sSQLCommand &= ", [StockReportedFlag] = " & CInt(.StockReportedFlag)
 
                 ' Build WHERE Clause
                 sSQLCommand &= " WHERE "
@@ -428,7 +424,7 @@ Partial Public Class clsPurchaseOrder
             sSQLCommand &= ", [AllowReceiptByCarton] "
             sSQLCommand &= ", [TotalCartons] "
             sSQLCommand &= ", [ActualReceiptDate] "
-            sSQLCommand &= ", [StockReportedFlag] " 'SC-8177 / SC-7680
+            sSQLCommand &= ", [StockReportedFlag] "
             ' The trailing space lets sCondition begin directly with WHERE or ORDER BY. It is
             ' appended as given, so it must be a complete clause. With the default empty string,
             ' every row is returned.

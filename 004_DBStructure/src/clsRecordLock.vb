@@ -401,7 +401,7 @@ Public Class clsRecordLock
 						' With messages suppressed, a disconnected lock is released at once,
 						' whatever the time setting.
 						If typConnection.chlHandler.SuppressMessages Then
-							Call UnLockRecord(rLock, typConnection, False)	'#87772
+							Call UnLockRecord(rLock, typConnection, False)
 							ClosePop = bClose And bFromListing
 							Return TrueFalseErrorType.Is_False
 						Else

@@ -123,14 +123,10 @@ Partial Public Class clsSalesOrder
                 strSQLAns = strSQLAns & ", [SourceID] "
                 strSQLAns = strSQLAns & ", [ServiceID] "
                 strSQLAns = strSQLAns & ", [OrderLinesTypeID] "
-                'START PA-1096
                 strSQLAns = strSQLAns & ", [FreightCost] "
                 strSQLAns = strSQLAns & ", [ExternalConsignmentNo] "
-                'END PA-1096
                 strSQLAns = strSQLAns & ", [ExternalID]"
-                'KF-1702
                 strSQLAns = strSQLAns & ", [CarrierLabelFileName]"
-                '@DD-2151
                 strSQLAns = strSQLAns & ", [IsTransfer] "
                 strSQLAns = strSQLAns & ", [MaxNumberUsed] "
                 strSQLAns = strSQLAns & " ) " & vbNewLine
@@ -226,7 +222,7 @@ Partial Public Class clsSalesOrder
                 strSQLAns = strSQLAns & ", " & .IncotermID
                 strSQLAns = strSQLAns & ", " & typConnection.dbcConnector.Str2SQL(.ReceiverPort)
                 strSQLAns = strSQLAns & ", " & typConnection.dbcConnector.Str2SQL(.WeighbridgeDocket)
-                strSQLAns = strSQLAns & ", " & .CurrencyID 'RW-684
+                strSQLAns = strSQLAns & ", " & .CurrencyID
                 strSQLAns = strSQLAns & ", " & .ExchangeRate
                 strSQLAns = strSQLAns & ", " & .AllowReceiptByCarton
 
@@ -239,31 +235,31 @@ Partial Public Class clsSalesOrder
                     If .DespatchDate.Date = Today() Then
                         ' A despatch dated today records the server's current time as the actual
                         ' despatch time.
-                        strSQLAns = strSQLAns & ", GetDate() " ' CLOUD-2013
+                        strSQLAns = strSQLAns & ", GetDate() "
                     Else
                         ' A despatch dated on any other day records the end of that day instead of
                         ' the current time. For example, a DespatchDate of the previous day gives
                         ' that previous day at its end-of-day time, as returned by DateEndofDay.
-                        strSQLAns = strSQLAns & ", " & typConnection.dbcConnector.Date2SQL(clsCommonFunctions.DateEndofDay(.DespatchDate, typConnection)) ' Sets time to 23:59 - CLOUD-1973
+                        strSQLAns = strSQLAns & ", " & typConnection.dbcConnector.Date2SQL(clsCommonFunctions.DateEndofDay(.DespatchDate, typConnection)) ' Sets time to 23:59
                     End If
                 End If
 
                 strSQLAns = strSQLAns & ", " & .StockReOrderID
-                strSQLAns = strSQLAns & ", " & .WebUserID 'RS-2156
-                strSQLAns = strSQLAns & ", " & .ManCustAddressFlag 'RS-2156
-                strSQLAns = strSQLAns & ", " & typConnection.dbcConnector.Str2SQL(.ManCustomerName) 'RS-2156
-                strSQLAns = strSQLAns & ", " & typConnection.dbcConnector.Str2SQL(.ManCustomerAddress) 'RS-2156
-                strSQLAns = strSQLAns & ", " & typConnection.dbcConnector.Str2SQL(.ManCustomerContact) 'RS-2156
-                strSQLAns = strSQLAns & ", " & .TemplateID 'RS-2020
+                strSQLAns = strSQLAns & ", " & .WebUserID
+                strSQLAns = strSQLAns & ", " & .ManCustAddressFlag
+                strSQLAns = strSQLAns & ", " & typConnection.dbcConnector.Str2SQL(.ManCustomerName)
+                strSQLAns = strSQLAns & ", " & typConnection.dbcConnector.Str2SQL(.ManCustomerAddress)
+                strSQLAns = strSQLAns & ", " & typConnection.dbcConnector.Str2SQL(.ManCustomerContact)
+                strSQLAns = strSQLAns & ", " & .TemplateID
                 strSQLAns = strSQLAns & ", " & .BoxNumber
-                strSQLAns = strSQLAns & ", " & .SourceID 'LN-67
-                strSQLAns = strSQLAns & ", " & .ServiceID 'ID-403
+                strSQLAns = strSQLAns & ", " & .SourceID
+                strSQLAns = strSQLAns & ", " & .ServiceID
                 strSQLAns = strSQLAns & ", " & .OrderLinesTypeID
-                strSQLAns = strSQLAns & ", " & .FreightCost 'START PA-1096
-                strSQLAns = strSQLAns & ", " & typConnection.dbcConnector.Str2SQL(.ExternalConsignmentNo) 'END PA-1096
+                strSQLAns = strSQLAns & ", " & .FreightCost
+                strSQLAns = strSQLAns & ", " & typConnection.dbcConnector.Str2SQL(.ExternalConsignmentNo)
                 strSQLAns = strSQLAns & ", " & typConnection.dbcConnector.Str2SQL(.ExternalID)
-                strSQLAns = strSQLAns & ", " & typConnection.dbcConnector.Str2SQL(.CarrierLabelFileName) 'KF-1702
-                strSQLAns = strSQLAns & ", " & .IsTransfer '@DD-2151
+                strSQLAns = strSQLAns & ", " & typConnection.dbcConnector.Str2SQL(.CarrierLabelFileName)
+                strSQLAns = strSQLAns & ", " & .IsTransfer
                 strSQLAns = strSQLAns & ", " & .MaxNumberUsed
                 ' This closes the VALUES list. The number of values here must equal the number of
                 ' columns named above, including the optional ActualDespatchDate.

@@ -908,7 +908,7 @@ Public Class clsSalesOrderAutoDespatch
     ''' List Of cls_SalesOrderBatchDetail
     ''' </returns>
     ''' <remarks>
-    ''' PRODUCT WAREHOUSE BUSINESS UNIT [#5837]
+    ''' PRODUCT WAREHOUSE BUSINESS UNIT
     '''  Added two columns SOHQtyAvailable and QtyAvailable
     ''' </remarks>
     Private Shared Function GetLineBatchDetails(
@@ -920,7 +920,7 @@ Public Class clsSalesOrderAutoDespatch
                     ByVal typConnection As IConnectionVars,
                     Optional ByVal typExistingSalesOrderBatchDetail As cls_SalesOrderBatchDetail = Nothing,
                     Optional bCanPickNegative As Boolean = False) As List(Of cls_SalesOrderBatchDetail)
-        '# PRODUCT WAREHOUSE BUSINESS UNIT[#5837]
+        '# PRODUCT WAREHOUSE BUSINESS UNIT
         Dim lstSalesOrderBatchdetail As New List(Of cls_SalesOrderBatchDetail)
 
         Try
@@ -1103,7 +1103,7 @@ Public Class clsSalesOrderAutoDespatch
     ''' typConnection As IConnectionVars
     ''' </param>
     ''' <returns> Boolean value </returns>
-    ''' <remarks>PRODUCT WAREHOUSE BUSINESS UNIT[#5837]</remarks>
+    ''' <remarks>PRODUCT WAREHOUSE BUSINESS UNIT</remarks>
     Private Shared Function PopulateBatchRowData(ByRef typBatchDetail As cls_SalesOrderBatchDetail, ByVal dtrPickBin As DataRowView,
                                 ByVal lSalesOrderLineID As Long, ByVal typConnection As IConnectionVars) As Boolean
         Dim bOK As Boolean = False

@@ -24,7 +24,7 @@ Public Class clsSalesOrderMakeProduct
     ''' UI message pump is serviced after each MasterBatch/VALLATRO_Job window is opened and
     ''' before the next one is created, preventing the stacking of disabled windows.
     '''
-    ''' Task#0010539 - Issue#0026136. If a JOB or BATCH already exists for
+    ''' If a JOB or BATCH already exists for
     ''' a MAKE ITEM then simply warn the user as the quantity remains the
     ''' same and edit the Job or Masterbatch details if the qty is changed.
     ''' </remarks>
@@ -263,8 +263,6 @@ Public Class clsSalesOrderMakeProduct
             ' nothing.
             If intNewWindowsOpened > 0 Then
                 If bModInst_BAK Then
-                    'Task#0010539 - Issue#0026136 13/12/2012
-                    '===============================
                     typConnection.chlHandler.MLMsg_Handler("frmSalesOrder_85", MsgBoxStyle.Information, intNewWindowsOpened)
                 ElseIf bModInst_MFG Then
                     typConnection.chlHandler.MLMsg_Handler("frmSalesOrder_86", MsgBoxStyle.Information, intNewWindowsOpened)
@@ -335,8 +333,6 @@ Public Class clsSalesOrderMakeProduct
 
             If intEditWindowsOpened > 0 Then
                 If bModInst_BAK Then
-                    'Task#0010539 - Issue#0026136 13/12/2012
-                    '===============================
                     typConnection.chlHandler.MLMsg_Handler("frmSalesOrder_87", MsgBoxStyle.Information, intEditWindowsOpened)
                 ElseIf bModInst_MFG Then
                     typConnection.chlHandler.MLMsg_Handler("frmSalesOrder_88", MsgBoxStyle.Information, intEditWindowsOpened)
@@ -688,7 +684,7 @@ Public Class clsSalesOrderMakeProduct
     End Class
 
     ''' <remarks>
-    ''' Task#0010539 - Issue#0026136  SalesOrderLine, DateWanted added
+    ''' SalesOrderLine, DateWanted added
     '''</remarks>
     Private Shared Function CheckFormulationsIfBatchExists(ByVal typMakeDetails As cls_MakeOrderLine, ByVal typConnection As IConnectionVars) As Boolean
 
@@ -747,7 +743,7 @@ Public Class clsSalesOrderMakeProduct
     End Function
 
     ''' <remarks>
-    ''' Task#0010539 - Issue#0026136  SalesOrderLine, DateWanted added
+    ''' SalesOrderLine, DateWanted added
     '''</remarks>
     Private Shared Function CheckManufacturingIfJobExists(ByVal typMakeDetails As cls_MakeOrderLine, ByVal typConnection As IConnectionVars) As Boolean
 

@@ -502,7 +502,6 @@ Public Class clsSalesOrderPrint
             clsAddress.GetAddress(_typConnection, typInvoice.ReceiverAddrID, _typDestAddress)
             GetProducts(typInvoice.NumField1)
 
-            'TASK:12019
             _typDebtor = clsDebtor.GetDebtor(_typInvoice.CustID, _typConnection, True, False)
             _typDebtorDelivRun = clsDeliveryRun.GetDeliveryRun(_typDebtor.DeliveryRunID, _typConnection)
 
@@ -525,7 +524,7 @@ Public Class clsSalesOrderPrint
                     _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, _typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 End If
 
-                'TASK:-15865 - Get generic line messages to print on the invoice
+                'Get generic line messages to print on the invoice
                 _dtsGenericMessages = _typConnection.prmParameters.GetParamDataset("GENERIC_LINE_MESSAGE", True, True)
                 If _typConnection.dbcConnector.DatasetIsEmpty(_dtsGenericMessages) = -1 Then
                     _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, _typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
@@ -967,10 +966,9 @@ Public Class clsSalesOrderPrint
                     End With
                 End With
 
-                'TASK:-18554
                 'GET The Customer or revised address
-                'Task:20130806170149: to print the requested address. Remove old revised address option 
-                'Task #20140110111145: Default Printing : add notes printing 
+                'to print the requested address. Remove old revised address option
+                'Default Printing : add notes printing
                 'Changed because it was looking for a Man_Customer address for the invoice that was not required
                 'Now using the customer address 0
                 If _typSalesOrder.ManCustAddressFlag = YesNoType.Yes Then
@@ -1000,9 +998,8 @@ Public Class clsSalesOrderPrint
             stbPageHeader.Replace("%CompanyFax%", HtmlEncode(_typCompanyInfo.FaxNo))
             stbPageHeader.Replace("%WebAddress%", HtmlEncode(_typCompanyInfo.WebAddress))
             stbPageHeader.Replace("%EmailAddress%", HtmlEncode(_typCompanyInfo.EmailAddress))
-            'Task#20130225185224 & Task#20130225181920 - Populating the total cartons in the invoice on the bottom on the invoice
+            'Populating the total cartons in the invoice on the bottom on the invoice
             stbPageHeader.Replace("%TotalCartons%", HtmlEncode(Format(_decTotalCartons, "#.####")))
-            'Task#20130315181457
             typWarehouse = clsWarehouse.GetWarehouse(_typConnection, _typSalesOrder.WarehouseID, False, False)
             stbPageHeader.Replace("%Warehouse%", HtmlEncode(typWarehouse.Description))
             stbPageHeader.Replace("%CustNo%", HtmlEncode(_typInvoice.CustCode))
@@ -1020,7 +1017,7 @@ Public Class clsSalesOrderPrint
             stbPageHeader.Replace("%CustDetails%", HtmlEncode(sCustomerDetails))
             stbPageHeader.Replace("%Contact%", HtmlEncode(_typDebtor.PostalContactPerson))
 
-            'TASK:-20597 - Retrieves the default email of the customer debtor currently 
+            'Retrieves the default email of the customer debtor currently
             'processing the invoice 
             typEmail = clsEmail.GetDefaultEmail(ReferenceType.emlref_Debtor, _typDebtor.ID, _typConnection)
             stbPageHeader.Replace("%CustomerEmail%", HtmlEncode(typEmail.EmailAddress))
@@ -1049,7 +1046,6 @@ Public Class clsSalesOrderPrint
 
             'populating the Release no from the salesorder textfield1
             stbPageHeader.Replace("%ReleaseNo%", HtmlEncode(_typSalesOrder.TextField1))
-            'task no. 20120123232911 
             'populating the Floorplan No from the salesorder table numfield2
             'populating the Floorplan Second Description from the mfgfloorplan table
             stbPageHeader.Replace("%FloorplanNo%", HtmlEncode(typFloorPlan.Code))
@@ -1083,7 +1079,7 @@ Public Class clsSalesOrderPrint
             stbPageHeader.Replace("%DelArea%", HtmlEncode(sDeliveryName))
             stbPageHeader.Replace("%DelRun%", HtmlEncode(sOPSheet))
 
-            'TASK:12019 Get customer related delivery run
+            'Get customer related delivery run
             stbPageHeader.Replace("%CustDelRun%", HtmlEncode(_typDebtorDelivRun.Code))
 
             stbPageHeader.Replace("%OrderDate%", HtmlEncode(_typConnection.mlpProcessor.FormatDate(_typInvoice.DateField3, "DATE_Short")))
@@ -1096,7 +1092,7 @@ Public Class clsSalesOrderPrint
             sSalesmanName = _typConnection.prmParameters.GetParamID("SALESMAN", SearchParam_Types.Parm_Code, _typInvoice.NumField2, SearchParam_SortByTypes.Parm_Description)
             stbPageHeader.Replace("%SalesmanName%", HtmlEncode(sSalesmanName))
 
-            'TASK#20130318103908 - Replaced OpSheet with Carrier Code on the invoice
+            'Replaced OpSheet with Carrier Code on the invoice
             Dim sCarrier As String
             sCarrier = _typConnection.prmParameters.GetParamID("CARRIER", SearchParam_Types.Parm_Code, _typInvoice.NumField8, SearchParam_SortByTypes.Parm_Code)
             stbPageHeader.Replace("%Carrier%", HtmlEncode(sCarrier))
@@ -1104,10 +1100,10 @@ Public Class clsSalesOrderPrint
             stbPageHeader.Replace("%AccountCode%", HtmlEncode(_typInvoice.CustCode))
             stbPageHeader.Replace("%Terms%", HtmlEncode(_sTerms))
 
-            'TASK:-15450 - Mapping the description as well as the code associated to the customer
+            'Mapping the description as well as the code associated to the customer
             stbPageHeader.Replace("%TermsDesc%", HtmlEncode(_sTermsDesc))
 
-            'TASK#20091210100516 - Get the print time from update date
+            'Get the print time from update date
             dteTime = _typSalesOrder.LastUpdated
             ' The print time is the sales order's last update time in 12-hour format.
             stbPageHeader.Replace("%PrintTime%", HtmlEncode(Format(dteTime, "hh:mm tt")))
@@ -1115,7 +1111,7 @@ Public Class clsSalesOrderPrint
             'If the Sales Order Vehicle Flag is ON then Get Fleet Details for the Invoice
             'else commit blank string for fleet details
 
-            'TASK:-14899 Added Condition to check Fleet Number is present
+            'Added Condition to check Fleet Number is present
             If _bSO_VehicleOn And _typSalesOrder.NumField1 > 0 Then
                 With _typSalesOrder.Fleet
                     Dim sVehicleMake As String = ""
@@ -1179,7 +1175,7 @@ Public Class clsSalesOrderPrint
                 stbPageFooter.Replace("%InvMessage%", "")
             End If
 
-            'TASK:-15845 - Check for generic messages that are to be printed on the line print out
+            'Check for generic messages that are to be printed on the line print out
             If _typConnection.dbcConnector.DatasetIsEmpty(_dtsGenericMessages) = 0 Then
                 stbPageFooter.Replace("%GenericLineMessage%", HtmlEncode(_dtsGenericMessages.Tables(0).Rows(0)("TextField4").ToString))
             Else
@@ -1187,7 +1183,7 @@ Public Class clsSalesOrderPrint
             End If
 
             stbPageFooter.Replace("%Terms%", HtmlEncode(_sTerms))
-            'TASK:-15450 - Mapping the description as well as the code associated to the customer
+            'Mapping the description as well as the code associated to the customer
             stbPageFooter.Replace("%TermsDesc%", HtmlEncode(_sTermsDesc))
 
             stbPageFooter.Replace("%SubTotal%", HtmlEncode(_typConnection.mlpProcessor.FormatNumber(_typInvoice.SubTotal, clsFormat.FormatNumericValue("SALES_INV_TOTAL_AMT", _typConnection, "Currency"))))
@@ -1209,7 +1205,6 @@ Public Class clsSalesOrderPrint
 
             stbPageFooter.Replace("%InvoiceNo%", HtmlEncode(_typInvoice.InvoiceNo))
 
-            'Task:-16248
             'populating the Field CounterStaff with the employee name
             stbPageFooter.Replace("%CounterStaff%", HtmlEncode(_typEmployee.Name))
 
@@ -1438,7 +1433,7 @@ Public Class clsSalesOrderPrint
                                         stbLines.Replace("%LineNo%", HtmlEncode(_iSelectedLineCount))
                                     End If
                                     stbLines.Replace("%Product%", HtmlEncode(.TextField1))
-                                    'TASK:12544 Description is read from InvoiceLine textfield2 so that user long overtyped description can appear on invoice
+                                    'Description is read from InvoiceLine textfield2 so that user long overtyped description can appear on invoice
                                     stbLines.Replace("%Description%", HtmlEncode(.TextField2))
                                     stbLines.Replace("%UOM%", HtmlEncode(.TextField3))
                                     strWeightUOM = .TextField3
@@ -1630,7 +1625,6 @@ Public Class clsSalesOrderPrint
 
                                 'Generic function has been added.
                                 iTempNotePos = iNoteIndex
-                                'TASK#20130318170736
                                 sLine = Print_Preview.PrintPreview_CommonFunction.GetWrapText(sizeAvailable, _
                                                                                                  sTextString, _
                                                                                                  sngTextWidth, _
@@ -1702,8 +1696,7 @@ Public Class clsSalesOrderPrint
             Dim iLineHeight As Integer = 0
             sLine = GetReportXML("LineDetail_CustProdDesc", iLineHeight)
 
-            'TASK:-15865 - Check for relevant customer product description from either Debtor set up OR from Sales order creation
-            'TASK: 13004
+            'Check for relevant customer product description from either Debtor set up OR from Sales order creation
             'The loading of the relevant products has been moved out of the for loop as it 
             'caused the complete reload for each page of an invoice 
             If sLine.Trim() <> "" Then
@@ -1923,7 +1916,6 @@ Public Class clsSalesOrderPrint
                 Dim sngTextWidth As Double
                 sngTextWidth = dblInstructionsWidth
 
-                'Task#20130318170736
                 sInstructionsLine = Print_Preview.PrintPreview_CommonFunction.GetWrapText(sizeAvailable, _
                                                                                      sTextString, _
                                                                                      sngTextWidth, _
@@ -1999,11 +1991,10 @@ Public Class clsSalesOrderPrint
         Try
             Dim typCustomerProduct As cls_WMS_CustomerProduct
             _hstCustProdDesc = New Hashtable
-            'Task 20080506141303: retrieving relevant customer product description from Invoice Line
+            'retrieving relevant customer product description from Invoice Line
 
 
             Dim ssql As String = ""
-            'TASK: 15772
             'Selecting from Product table for AdditionalDesc to remove dependancy on specificstocklink being created
             ssql = " SELECT "
             ssql += "  CP.ProductID "
@@ -2012,8 +2003,6 @@ Public Class clsSalesOrderPrint
             ssql += " FROM "
             ssql += "  [FMS_InvoiceLines] AS [IL] "
             ssql += "  INNER JOIN "
-            'TASK: 20957
-            '20130227171047/20130306134103
             ssql = ssql & "  [WMS_CustomerProduct] [CP] ON (IL.Numfield9 = CP.ProductID AND CP.CustomerID = " & lCustomerID & ") "
             ssql += " WHERE "
             ssql = ssql & "  IL.InvoiceHeaderID = " & lInvoiceID

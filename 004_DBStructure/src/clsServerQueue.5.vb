@@ -182,7 +182,7 @@ Partial Public Class clsServerQueue
                         strSQL.Append(", " & drBatchDetail.Item("BinLocationID"))
                         strSQL.Append(", " & drBatchDetail.Item("ScannedFlag"))
                         strSQL.Append(", " & clsCommonFunctions.BooleanToYesNo(bIsNew, typConnection))
-                        strSQL.AppendLine(", " & drBatchDetail.Item("QtyOrdered")) ' put at end to invalid subsequent entreis (Bug 1332)
+                        strSQL.AppendLine(", " & drBatchDetail.Item("QtyOrdered")) ' put at end to invalid subsequent entreis
                         strSQL.Append(", " & drBatchDetail.Item("PDAStockOrderBatchDetailID"))
                         ' StockNotesID falls back to 0 when the column is absent or null.
                         ' StockNotes is sent only when present, so the procedure receives one

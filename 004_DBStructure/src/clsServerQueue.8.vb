@@ -106,7 +106,6 @@ Partial Public Class clsServerQueue
             Return False
         End Try
     End Function
-    '1240
     Private Shared Function ProcessLabelVerification(typServerQueue As cls_ServerQueue, typConnection As LANTAVIA.Interfaces.IConnectionVars) As Boolean
         Try
             Dim strSQL As New StringBuilder
@@ -241,7 +240,6 @@ Partial Public Class clsServerQueue
                 strSQL.AppendLine(" AND TMS_CNItemLine.LabelVerified = " & CInt(YesNoType.Yes) & " ")
                 bolSuccessfulThroughout = typConnection.dbcConnector.ExecSQL(strSQL.ToString)
                 Dim typBulkSlip As cls_CustomerOrderBulkSlip = clsCustomerOrderBulkSlip.GetCustomerOrderBulkSlip(lngBulkSlipID, typConnection)
-                '#1539
                 typConnection.chlHandler.UserID = typServerQueue.UserID
                 clsAuditLog.AuditLog(ENumAuditLog_SourceName.Customer_Order_Bulk_Slip, EnumAuditLog_Action.Verified, CStr(lngBulkSlipID), "Slip No: " + typBulkSlip.SlipNumber, typConnection, False)
             End If
@@ -262,7 +260,6 @@ Partial Public Class clsServerQueue
         End Try
     End Function
 
-'#4227
 
     Public Shared Function ProcessReAllocateReservations(typServerQueue As cls_ServerQueue, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars, lstRePriceList As List(Of cls_ServerQueue), typRePriceConsignment As IRepriceConsignment) As Boolean
 

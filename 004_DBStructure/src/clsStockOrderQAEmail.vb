@@ -3,7 +3,6 @@ Imports LANTAVIA.Interfaces
 
 Public Class clsStockOrderQAEmail
     ''' <summary>
-    ''' Support Ticket IN-24977
     ''' Checks receiver email, attachments and send Stock Order QA emails
     ''' </summary>
     ''' <param name="typStockOrder">StockOrder Entity</param>
@@ -17,7 +16,6 @@ Public Class clsStockOrderQAEmail
     End Function
 
     ''' <summary>
-    ''' Support Ticket IN-24977
     ''' Checks receiver email, attachments and send Stock Order QA emails
     ''' </summary>
     ''' <param name="lStockOrderID">Stock Order ID</param>
@@ -57,7 +55,6 @@ Public Class clsStockOrderQAEmail
 
             ' The Using block disposes the email log object even when sending throws.
             Using clsEmailLogStockOrder As New clsEmailLog.StockOrderQA(typConnection)
-                'BEGIN Support Ticket IN-24977
                 'Send message to let user know it was automatically sent
                 If clsEmailLogStockOrder.EmailStockOrderQA(lStockOrderID, typStockOrder.OrderNo, bWithinTxn) = True AndAlso bDoNotShowMessage = False Then
                     ' With exactly one recipient the message names that address; with several, a
@@ -68,7 +65,6 @@ Public Class clsStockOrderQAEmail
                         typConnection.chlHandler.MLMsg_Handler("frmInvoiceListing_6", MsgBoxStyle.ApplicationModal)
                     End If
                 End If
-                'END Support Ticket IN-24977
 
             End Using
 
@@ -83,7 +79,6 @@ Public Class clsStockOrderQAEmail
     End Function
 
     ''' <summary>
-    ''' Support Ticket IN-24977
     ''' Get Email Address from Warehouse Suppervisor contact type
     ''' </summary>
     ''' <param name="eReferenceType">Reference Type</param>

@@ -631,7 +631,7 @@ Public Class clsTMSPOP
                                     If bSuccess Then
                                         'Update the consignment and mark it as undeliverable
                                         bSuccess = clsConsignment.UpdateConsigmmentStatus(typTMS_POP.ConsignmentID, eConsignOperStatus.NotPickedUp, typConnection, eConsignFinStatus.NoCharge, False, False, DateTime.MinValue, -1)
-                                        'Jira 8942 to set PopUpRepriceOnSave flag whenever necessary (before changes, it did not happen always)
+                                        'to set PopUpRepriceOnSave flag whenever necessary (before changes, it did not happen always)
                                         bRepriceConsignment = True
                                         If Not lstRepriceConsignments.Contains(typTMS_POP.ConsignmentID) Then lstRepriceConsignments.Add(typTMS_POP.ConsignmentID)
 
@@ -674,14 +674,14 @@ Public Class clsTMSPOP
                     blnFirstLineAction = False
                 Next
 
-                'Jira 8968 only need reprice ONCE
+                'only need reprice ONCE
                 If typTMS_POP.DateArrived.Year > 1 AndAlso _typConsignmentDefaults.GetValue_DefaultValue("PRICE_BY_PICKUP_DATE") = clsYesNoVar.Yes(typConnection) AndAlso Not lstRepriceConsignments.Contains(typTMS_POP.ConsignmentID) Then
                     Call clsConsignment.QueueForReprice(typTMS_POP.ConsignmentID, typConnection)
 
                 End If
 
                 'POD processing indicates success 
-                '#8511 need to delete the extra charges
+                'need to delete the extra charges
                 If bSuccess Then
                     ' Driver extra charges for this POP are copied first. The PDA rows are deleted
                     ' only if that copy succeeded, so a failed save leaves them in place.

@@ -152,7 +152,6 @@ Partial Public Class clsTMS_Manifest
             sb.AppendLine("    WHEN MTRK.ManifestType IN(" & e_TrackingLocation.Delivery & "," & e_TrackingLocation.Collection & ") THEN ")
             sb.AppendLine("       " & typTrackingParams.ReadyStatusID)
 
-            ''' Start of DPDEV-775 ''''
 
             sb.AppendLine("    WHEN MTRK.ManifestType = " & e_TrackingLocation.Remove & " THEN ")
             sb.AppendLine("       " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.DEPOT_RUN_COMPLETED, ReturnTypes.NumField1, False))
@@ -167,7 +166,6 @@ Partial Public Class clsTMS_Manifest
             sb.AppendLine("       " & typTrackingParams.ReadyStatusID)
             sb.AppendLine("    WHEN MTRK.ManifestType IN(" & e_TrackingLocation.Deliver & ", " & e_TrackingLocation.Runsheet & ", " & e_TrackingLocation.Collect & ") THEN ")
 
-            ''' End of DPDEV-775 ''''
 
             sb.AppendLine("       " & typTrackingParams.ReadyStatusID)
             sb.AppendLine("    ELSE ")

@@ -117,7 +117,7 @@ FunctionExit:
             bReturn = False
             If typConsignment Is Nothing Then GoTo FunctionExit
             If Val(_typPricingDefaults.GetValue("DISABLE_TMS_PRICING", enumReturnValue.RV_ID)) = Val(clsYesNoVar.GetValue(Me._typConnection, LANTAVIA.Enums.YesNoType.Yes, LANTAVIA.Enums.ReturnTypes.ID)) Then
-                'BSUPP-99 - Do not automatically re-price consignments on save if the TMS pricing module is disabled at the Client
+                'Do not automatically re-price consignments on save if the TMS pricing module is disabled at the Client
                 bReturn = True
                 GoTo FunctionExit
             End If
@@ -189,7 +189,7 @@ FunctionExit:
                 bReturn = typPricingObject.Calculate(typConsignment)
             End If
 
-            '***BPRD-119 Populate the Line Cost Weight for passing to Fuel Surcharge PRICING
+            '***Populate the Line Cost Weight for passing to Fuel Surcharge PRICING
             Dim typLine As cls_TMS_ConsignmentLine
             Dim lChargeableCommodityID As Long
             Dim typCommodity As clsCommodityVariables
@@ -222,7 +222,6 @@ FunctionExit:
                 ' 125.
                 typLine = typConsignment.ConsignmentLines(CInt(lLineCount))
 
-                'BBWMB-180
                 If _typPricingDefaults.GetValue_DefaultValue("ALWAYS_POPULATE_CUBIC_WEIGHT") <> clsYesNoVar.Yes(Me._typConnection) Then
                     'get cubic conversion unit
                     Dim decCubicConversionUnit As Decimal = pricingLine.GetCubicConversionUnit(typConsignment, lLineCount, pricingLine.PricingCodes(0))
@@ -235,7 +234,6 @@ FunctionExit:
                     typLine.CubicWeight = decCubicWeight
                 End If
 
-                'BSUP-440
                 'Determine the Cost Weight of the Actual and Cubic2 weights
                 If typLine.Weight > CDbl(typLine.CubicWeight) Then
                     typLine.CostWeight = New Decimal(typLine.Weight)
@@ -251,7 +249,6 @@ FunctionExit:
                     'Get the default applied weight for each unit of the chargeableCommodity ID
                     typLine.CostWeight = clsParamVar.GetNumericValue(Me._typConnection, "COMMODITY", ReturnTypes.ID, lChargeableCommodityID, ReturnTypes.NumField1, False, False)
                 End If
-                ' End of BSUP-440
 
                 'Ensure LineCost weight has a weight if INCLINE metrics were used for pricing product
                 '=====================================================================================
@@ -269,7 +266,7 @@ FunctionExit:
             ' charge lines as left by the pricing run.
             typConsignment.TotalCostWeight = decTotalCostWeight
 
-            'BDISP-96 - rounding zero value subtotal when line expense applied to Consignment Total where EC line is unused
+            'rounding zero value subtotal when line expense applied to Consignment Total where EC line is unused
             Call RoundExtraCharges(typConsignment)
 
 FunctionExit:
@@ -304,7 +301,7 @@ FunctionExit:
                 decTaxRate = _decDefaultTaxRate
             End If
 
-            'BSUPP-46 - NO TAX APPLIED WHERE CUSTOMER IS TAX EXEMPT
+            'NO TAX APPLIED WHERE CUSTOMER IS TAX EXEMPT
             If typConsignment.Customer.TaxExemptFlag = LANTAVIA.Enums.YesNoType.Yes Then
                 decTaxRate = 0
             End If
@@ -330,7 +327,7 @@ FunctionExit:
                 ' Total is the exact sum of the three stored figures.
                 .ExtraCharges = decTotalValue
 
-                'BSUPP-33 - RECURSION ERROR PREVENTS CN TOTAL CALCULATION IN TMS PRICING
+                'RECURSION ERROR PREVENTS CN TOTAL CALCULATION IN TMS PRICING
                 'Remove subordinate calculations from CN properties that are recursive - these will error later during saving entries if included in pricing
                 .Tax = Mod_GlobalVariables.gcmlFunction.RoundNumber((.SubTotal + .ExtraCharges) * (decTaxRate / 100), -1)
                 .Total = CDec(.SubTotal + .ExtraCharges + .Tax)
@@ -386,7 +383,6 @@ FunctionExit:
             For lLineCount As Long = 0 To typConsignment.ConsignmentLines.Count - 1
                 Dim typLine As cls_TMS_ConsignmentLine = typConsignment.ConsignmentLines(CInt(lLineCount))
 
-                'BBWMB-180
                 If _typPricingDefaults.GetValue_DefaultValue("ALWAYS_POPULATE_CUBIC_WEIGHT") <> clsYesNoVar.Yes(Me._typConnection) Then
                     'get cubic conversion unit
                     Dim decCubicConversionUnit As Decimal = pricingLine.GetCubicConversionUnit(typConsignment, lLineCount, pricingLine.PricingCodes(0))
@@ -396,7 +392,6 @@ FunctionExit:
                     typLine.CubicWeight = decCubicWeight
                 End If
 
-                'BSUP-440
                 'Determine the Cost Weight of the Actual and Cubic2 weights
                 If typLine.Weight > CDbl(typLine.CubicWeight) Then
                     typLine.CostWeight = New Decimal(typLine.Weight)
@@ -410,7 +405,6 @@ FunctionExit:
                     'Get the default applied weight for each unit of the chargeableCommodity ID
                     typLine.CostWeight = clsParamVar.GetNumericValue(Me._typConnection, "COMMODITY", ReturnTypes.ID, lChargeableCommodityID, ReturnTypes.NumField1, False, False)
                 End If
-                ' End of BSUP-440
 
                 'Ensure LineCost weight has a weight if INCLINE metrics were used for pricing product
                 '=====================================================================================

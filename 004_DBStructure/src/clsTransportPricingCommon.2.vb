@@ -41,7 +41,7 @@ Partial Public Class clsTransportPricingCommon
         Try
             ' Set when the consignment's freight type, or any line's freight type, has parameter
             ' value 1. This makes FreightType_1050 a required charge.
-            Dim bolContainsFreightType1 As Boolean = False '26/07/2017 - MP-214
+            Dim bolContainsFreightType1 As Boolean = False
             Dim typSearch As cls_PricingSearch
             typSearch = New cls_PricingSearch
             ' A clone, because ApplyConMinimumFlag is changed during the loop. The caller's
@@ -49,7 +49,7 @@ Partial Public Class clsTransportPricingCommon
             Dim senderreceiverDefaults As cls_SenderReceiverDefault = typSenderReceiverDefaults.Clone
             Dim bolIsChargeTypeBranchCharge As Boolean = False
 
-            '26/07/2017 - MP-214 : Check for line level freight type
+            'Check for line level freight type
             If CInt(Val(clsParamVar.GetValue(typConnection, "FREIGHT_TYPE", 6, typConsignment.FreightTypeID, 10, False, False))) = 1 Then
                 bolContainsFreightType1 = True
             Else
@@ -154,7 +154,7 @@ Partial Public Class clsTransportPricingCommon
                         ' charge before ApplyHandUnloadFlag is considered.
                         If typConsignment.IsHandUnload = YesNoType.Yes Then
                             bolChargeRequired = True
-                        Else '09/10/2017 - MP-211
+                        Else
                             If senderreceiverDefaults.DoNotApplyHandUnloadFlag = YesNoType.Yes Then
                                 bolChargeRequired = False
                             Else
@@ -198,7 +198,7 @@ Partial Public Class clsTransportPricingCommon
                         ' minimum is never added twice.
                         senderreceiverDefaults.ApplyConMinimumFlag = YesNoType.No
 
-                        If senderreceiverDefaults.DoNotApplyConMinimumFlag = YesNoType.Yes Then '09/10/2017 - MP-211 - Autorise exceptions
+                        If senderreceiverDefaults.DoNotApplyConMinimumFlag = YesNoType.Yes Then 'Autorise exceptions
                             bolChargeRequired = False
                         Else
                             bolChargeRequired = isApplicable
@@ -212,7 +212,7 @@ Partial Public Class clsTransportPricingCommon
                             lstChargeableProduct.Count > 0 AndAlso _
                             prcCode.Contains(enumPricingTableType.ChargeableProduct) Then 'No search arround this pricing table.  
 
-                            bolAppendExtraCharge = True '13/11/2017 - MP-224
+                            bolAppendExtraCharge = True
 
                         End If
 
@@ -299,7 +299,7 @@ Partial Public Class clsTransportPricingCommon
                         bolChargeRequired = True
 
                     Case enumInternalPricingCode.EntrySurcharge_1000 '08/11/2017
-                        'Condition added 13/11/2017. MP-224
+                        'Condition added 13/11/2017.
                         If typCalc.CanApplyBasicExtraCharge(typConnection) Then
                             ' The quantity is the count for the chosen method. For example, three
                             ' weight-based lines give quantity 3. A method not listed leaves the
@@ -313,7 +313,7 @@ Partial Public Class clsTransportPricingCommon
                                     decVariableValueFromSearch = typCalc.lstWeightBasedProducts.Count
                             End Select
                             bolChargeRequired = True
-                            bolAppendExtraCharge = True 'To allow for search without Collect/Deliver criteria - MP-224 - 13/11/2017
+                            bolAppendExtraCharge = True 'To allow for search without Collect/Deliver criteria
                         Else
                             decVariableValueFromSearch = 0
                             bolChargeRequired = False
@@ -404,7 +404,7 @@ Partial Public Class clsTransportPricingCommon
                         PopulateOversizeChargePricingCriteria(prcCode, typSearch, typConsignment, typConnection, strScalesWeightEval)
                     End If
 
-                    If bolAppendExtraCharge Then '13/11/2017 MP-224.
+                    If bolAppendExtraCharge Then
 
                         'Because this extra charge is greedy (it collects the values setup across all related pricing items (products) and assigns them to the provided pricing criteria, 
                         'those the matched products all tie back to the higher-level consignment pricing method, three circumstances must be tested before this pricing method 
@@ -456,7 +456,7 @@ Partial Public Class clsTransportPricingCommon
                     If intSearchResult = TrueFalseErrorType.False Then
                         'No match found, look at the pricing table for a charge
 
-                        'Item below was added to address pricing issue reported in MP-1080 - 28/06/2021
+                        'Item below was added to address pricing issue - 28/06/2021
 
                         'Bucket Search, Backup Search, & Line Search:
                         intSearchResult = RetrySearchIfConsignmentLineBased(typConnection, typSearch, prcCode, typConsignment)
@@ -615,7 +615,7 @@ Partial Public Class clsTransportPricingCommon
                         ElseIf decVariableValueFromSearch = -1 And typConsignment.ExtraChargeLines(intExtraCharge).Quantity > 0 Then
                             typConsignment.ExtraChargeLines(intExtraCharge).Quantity = typConsignment.ExtraChargeLines(intExtraCharge).Quantity
                         ElseIf typConsignment.ZeroCostConsignment = YesNoType.Yes Then
-                            typConsignment.ExtraChargeLines(intExtraCharge).Quantity = 1 'bug 155 - zero charge
+                            typConsignment.ExtraChargeLines(intExtraCharge).Quantity = 1 'zero charge
                         Else
                             If typConsignment.ExtraChargeLines(intExtraCharge).Override = YesNoType.No Then
                                 typConsignment.ExtraChargeLines(intExtraCharge).Quantity = decVariableValueFromSearch
@@ -652,13 +652,12 @@ Partial Public Class clsTransportPricingCommon
                 End If
             End If
 
-            If senderreceiverDefaults.ApplyConMinimumFlag = YesNoType.Yes Then '09/10/2017 - MP-211
+            If senderreceiverDefaults.ApplyConMinimumFlag = YesNoType.Yes Then
 
                 'Append Consignment Minimum charge in some capacity since sender/receiver charge has been set to 'add'.
 
                 Dim typConExtraCharge As clsNewPricingCodeVariables
 
-                '09/10/2017 - MP-211
                 If typConsignment.IsConsolidatedChild = YesNoType.Yes Then
                     ' A consolidated child receives the credit minimum instead of the normal
                     ' consignment minimum.
@@ -685,13 +684,12 @@ Partial Public Class clsTransportPricingCommon
 
             ' Unlike the minimum flag, ApplyHandUnloadFlag is never cleared in the loop. This
             ' append therefore runs even when HandUnload_1007 was already evaluated there.
-            If senderreceiverDefaults.ApplyHandUnloadFlag = YesNoType.Yes Then '09/10/2017 - MP-211
+            If senderreceiverDefaults.ApplyHandUnloadFlag = YesNoType.Yes Then
 
                 'Append Hand Unload charge in some capacity since sender/receiver charge has been set to 'add'.
 
                 Dim typHUExtraCharge As clsNewPricingCodeVariables
 
-                '09/10/2017 - MP-211
                 typHUExtraCharge = New clsNewPricingCodeVariables(enumInternalPricingCode.HandUnload_1007, typConnection.chlHandler, typConnection.prmParameters)
                 typSearch.SearchQuantity = 1
                 typSearch.VariableValue = 0

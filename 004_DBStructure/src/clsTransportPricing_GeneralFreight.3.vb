@@ -73,7 +73,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                                 ' with 200 of 600 gives 30 × 200/600 = 10. The clone is
                                 ' written to both Total and Rate, so the child line carries
                                 ' its share as a flat amount.
-                                Dim lapportioned As Decimal = gcmlFunction.RoundNumber(typEC.Total * CDec(typConLine.SubTotal / decTotal), -1) '-1 on the rounding: DF #404
+                                Dim lapportioned As Decimal = gcmlFunction.RoundNumber(typEC.Total * CDec(typConLine.SubTotal / decTotal), -1) '-1 on the rounding
                                 decTotalApportioned += lapportioned
                                 typFuelLevyEC = typEC.Clone
                                 typFuelLevyEC.Total = lapportioned

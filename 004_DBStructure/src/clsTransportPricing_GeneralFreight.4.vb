@@ -75,7 +75,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                     ' Descriptions are skipped only for lines over the dimensions when exceeding
                     ' them is set to raise an exception.
                     If _bExceedDimensionsCausesException = False Or clsChargeCommodity._DimensionsExceeded <> LANTAVIA.Enums.YesNoType.Yes Then
-                        'TMS-453 we don't need the line quote descriptions to change depending on the pricing code
+                        'we don't need the line quote descriptions to change depending on the pricing code
                         clsTransportPricingCommon.InitialisePricingLineDescriptions(typConsignment, i, _typCommodityVar, _typConnection)
                     End If
 
@@ -140,11 +140,11 @@ Partial Public Class clsTransportPricing_GeneralFreight
                                 If typAddPricingCode Is typCurPricingCode Then
                                     typCollectiveCommodity.ChargeQty = decChargeQty
                                     _typCalc.TotalCommodityPrice += typCollectiveCommodity.LineTotal
-                                    'TMS-1436 keep hold of weight and cubic for on forwarding
+                                    'keep hold of weight and cubic for on forwarding
                                     _typCalc.TotalWeight_Onforwarding += clsChargeCommodity.Metrics.Weight
                                     _typCalc.TotalCubic_Onforwarding += clsChargeCommodity.Metrics.Cubic
-                                    'TMS-453 this was previously only populated when exceeding dimensions causes exception, now it is always populated
-                                    'TMS-618 Add On pricing and cubic
+                                    'this was previously only populated when exceeding dimensions causes exception, now it is always populated
+                                    'Add On pricing and cubic
                                     _typCalc.TotalWeight_Commodity += clsChargeCommodity.Metrics.Weight
                                     _typCalc.TotalCubic_Commodity += clsChargeCommodity.Metrics.Cubic
                                     typLineChargeDetail._CommodityDetail(i) = typCollectiveCommodity
@@ -242,7 +242,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                             AndAlso (_eOverallMethod <> LANTAVIA.Enums.enumConOverallPricingMethod.Assign_Weight_To_Suburbs_Commodities Or e_QtyReturned = LANTAVIA.Enums.enumOverallWeightCalulationType.Cubic_calculation) Then
                             _typCalc.TotalWeight += (decConvToUse * clsChargeCommodity.Metrics.Cubic)
                             _typCalc.TotalCubic += clsChargeCommodity.Metrics.Cubic
-                            'TMS-1436 keep hold of weight and cubic for on forwarding
+                            'keep hold of weight and cubic for on forwarding
                             _typCalc.TotalWeight_Onforwarding += (decConvToUse * clsChargeCommodity.Metrics.Cubic)
                             _typCalc.TotalCubic_Onforwarding += clsChargeCommodity.Metrics.Cubic
                             typLineChargeDetail._ChargingByCubicWeight = True
@@ -250,10 +250,10 @@ Partial Public Class clsTransportPricing_GeneralFreight
                         Else
                             _typCalc.TotalWeight += clsChargeCommodity.Metrics.Weight
                             _typCalc.TotalCubic += clsChargeCommodity.Metrics.Cubic
-                            'TMS-1436 keep hold of weight and cubic for on forwarding
+                            'keep hold of weight and cubic for on forwarding
                             _typCalc.TotalWeight_Onforwarding += clsChargeCommodity.Metrics.Weight
                             _typCalc.TotalCubic_Onforwarding += clsChargeCommodity.Metrics.Cubic
-                            'TMS-102 - Always populate cubic weight from pricing default EXTRA_DETAILS.ALWAYS_POPULATE_CUBIC_WEIGHT
+                            'Always populate cubic weight from pricing default EXTRA_DETAILS.ALWAYS_POPULATE_CUBIC_WEIGHT
                             If _typPricingDefaultVar.GetValue_DefaultValue("ALWAYS_POPULATE_CUBIC_WEIGHT") = clsYesNoVar.Yes(_typConnection) Then
                                 clsChargeCommodity.CubicWeight = CDec(decConvToUse * clsChargeCommodity.Metrics.Cubic)
                             Else

@@ -67,7 +67,6 @@ Partial Public Class clsTransportPricing_GeneralFreight
                                 If chg.ApplyToMinimum = YesNoType.Yes Then
                                     decAddedCharge -= extra.Total
                                     decTotal += extra.Total
-                                    'cio-514
                                     If extra.Total > 0 Then
                                         ' Builds " (including A $x, B $y" here; the closing
                                         ' parenthesis is added after the loop.
@@ -256,11 +255,11 @@ Partial Public Class clsTransportPricing_GeneralFreight
                 }
                 Dim typCommodity As cls_Param = clsParamVar.GetClass(_typConnection, "COMMODITY", typLine.CommodityID, False)
                 Dim decMaxWeight As Decimal = typCommodity.NumField5
-                Dim maxDimensions As List(Of Integer) = New List(Of Integer)({typCommodity.NumField6, typCommodity.NumField7, typCommodity.NumField8})  'cio-2134: 6, 7 and 8 are actually x, y and z.
+                Dim maxDimensions As List(Of Integer) = New List(Of Integer)({typCommodity.NumField6, typCommodity.NumField7, typCommodity.NumField8})  '6, 7 and 8 are actually x, y and z.
 
                 If bUseCharges Then
                     decMaxWeight = typCommodity.NumField11
-                    maxDimensions = New List(Of Integer)({typCommodity.NumField12, typCommodity.NumField13, typCommodity.NumField14})   'cio-2134: 12, 13, 14 are actually x_Surcharge, y_Surcharge and z_Surcharge
+                    maxDimensions = New List(Of Integer)({typCommodity.NumField12, typCommodity.NumField13, typCommodity.NumField14})   '12, 13, 14 are actually x_Surcharge, y_Surcharge and z_Surcharge
                 End If
 
                 Dim unitQty As Decimal = typLine.UnitQty
@@ -284,7 +283,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
 
                 End If
 
-                'cio-359-checks each commodity on each line and puts dimensions into a variable. This is then compared to variable showing numbers allowed. Also checks for pallet space, allowed weight
+                'checks each commodity on each line and puts dimensions into a variable. This is then compared to variable showing numbers allowed. Also checks for pallet space, allowed weight
                 If Not bCheckMaxPerUnit AndAlso Not bUseMaxTotalWeight AndAlso
                    decMaxWeight <> 0 AndAlso typLine.Weight <> 0 AndAlso
                    unitQty <> 0 AndAlso
@@ -358,7 +357,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                         typLine.CalcDescription.Clear()
                         typLine.CalcDescription.Append(sMessage)
 
-                        'cio-1840: items are now consolidated, so the consignment itself is not flagged here. If any lines PricedOK is zero, then the parent consignment will also be flagged.
+                        'items are now consolidated, so the consignment itself is not flagged here. If any lines PricedOK is zero, then the parent consignment will also be flagged.
                         If typConsignment.OverrideSubTotal <> YesNoType.Yes And typConsignment._ChargeOverrideSubtotal <> YesNoType.Yes Then
 
                             typConsignment.PricedOK = 0
@@ -381,7 +380,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                                         typConsignment.ConsignmentExceptions.Add(typException)
 
                                     Case Else
-                                        'cio-698: do nothing
+                                        'do nothing
                                 End Select
                             End If
                         End If
@@ -407,7 +406,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
 
 
                 'add the total number and weight for commodities on this consignment.
-                If bUseMaxTotalWeight Then 'cio-1843: if needed, we add the unit weight of each commodity to the total consignment weight. If bCubicOnly is true, then the dimensions are ignored and set dimensions are bypassed.
+                If bUseMaxTotalWeight Then 'if needed, we add the unit weight of each commodity to the total consignment weight. If bCubicOnly is true, then the dimensions are ignored and set dimensions are bypassed.
                     ' Sums every line, since the per-line weight check is skipped in this mode.
                     lTotalUnitQty += unitQty
                     decTotalWeight += typLine.Weight
@@ -421,7 +420,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                         collUnitQty.Add(typLine.CommodityID, 0)
                         collCommodities.Add(typLine.CommodityID, 0)
                     End If
-                    'cio-2157... collect the total weight and Number of Unit quanitites for each commodity of the same commodity type
+                    'collect the total weight and Number of Unit quanitites for each commodity of the same commodity type
                     collCommodities(typLine.CommodityID) += typLine.Weight
                     collUnitQty(typLine.CommodityID) += unitQty
                 End If

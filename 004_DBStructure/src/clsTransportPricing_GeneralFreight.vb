@@ -448,7 +448,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
 				' the subtotal changed, the revenue is marked incomplete, or the lines sum to
 				' zero while the subtotal does not. This happens only when priced OK.
 				Dim decTotalSumRevenueLines As Decimal = typCalcClsConsignment.RevenueLines.Sum(Function(r) r.Amount)
-				' NR-8471 - Add condition that ignores zero-total revenues, unless all revenue lines are zero and it cannot be decided otherwise
+				' Add condition that ignores zero-total revenues, unless all revenue lines are zero and it cannot be decided otherwise
 				If typCalcClsConsignment._UseRevenueLines And
 					   (decOriginalSubTotal <> typCalcClsConsignment.SubTotal OrElse typCalcClsConsignment.RevenueIncompleteFlag = YesNoType.Yes OrElse
 					   (decTotalSumRevenueLines = 0 And typCalcClsConsignment.SubTotal <> 0)) _

@@ -66,7 +66,7 @@ Partial Public Class frmProductPriceLevels
                     sSQL.AppendLine("  ,0 AS ProductStyleID ")
                 End If
                 sSQL.AppendLine("  ,PAU.UOMID As [UOMID]  ")
-                ' BUG 21416 - Added product group ml table.
+                ' Added product group ml table.
                 sSQL.AppendLine("  ,CASE WHEN PG_ML.ID IS NULL THEN PG.Code ELSE PG_ML.Code END As [ProductGroup]  ")
                 sSQL.AppendLine("  ,CASE WHEN U_ML.ID IS NULL THEN U.Code ELSE U_ML.Code END As [UOM] ")
                 sSQL.AppendLine("  ,PPL.EffectiveDate AS [EffectiveDate] ")
@@ -111,7 +111,6 @@ Partial Public Class frmProductPriceLevels
                 Next
                 sSQL.AppendLine(" FROM  [ProdAltUOM] AS [PAU] ")
                 sSQL.AppendLine("   LEFT JOIN [Product] AS [P] ON [P].ID = [PAU].ProductID ")
-                ' BUG 21164 
                 sSQL.AppendLine("   LEFT JOIN ProductStyle ON ProductStyle.ID = P.ProductStyleID")
                 sSQL.AppendLine("   LEFT JOIN [ProductCost] AS [PCost] ON ")
                 sSQL.AppendLine("   ( ")
@@ -123,7 +122,6 @@ Partial Public Class frmProductPriceLevels
                 sSQL.AppendLine("   LEFT JOIN [Param] AS [U] ON [PAU].UOMID = U.ID ")
                 sSQL.AppendLine("   LEFT JOIN [Param_ML] AS [U_ML] ON (U.ID = U_ML.ID AND U_ML.LanguageID = " & _typConnection.chlHandler.Language.CurrentLanguageID & ") ")
                 sSQL.AppendLine("   LEFT JOIN [Param] AS [PG] ON P.ProductGroupID = PG.ID ")
-                ' BUG #21175
                 sSQL.AppendLine("   LEFT JOIN [Param_ML] AS [PG_ML] ON (PG.ID = PG_ML.ID AND PG_ML.LanguageID = " & _typConnection.chlHandler.Language.CurrentLanguageID & ")")
                 ' An inner join here keeps only products that belong to the chosen report group.
                 If txtReportGroup.ID > 0 Then
