@@ -164,7 +164,7 @@ Partial Public Class clsConsignment
                         If bBookingSystem Then
                             sSQLQuery += " SET @ConsignmentNo = " & "(" & clsCommonFunctions.GenerateNumber(typConnection, "CONSIGNMENT_BOOKING") & ")" & vbCrLf
                         Else
-                            ' ATS123-32 Generate a new consolidated parent consignment number
+                            ' Generate a new consolidated parent consignment number
                             If bConsolidatedParent Then
                                 sSQLQuery += " SET @ConsignmentNo = " & "(" & clsCommonFunctions.GenerateNumber(typConnection, "CONSOLIDATED_CONSIGNMENT") & ")" & vbCrLf
                             Else

@@ -55,9 +55,6 @@ Public Class clsCycleCountGeneration
         '*     typConnection - IConnectionVars
         '*     dteGenerationDate - Date
         '*     lDefaultCategoryID - Long
-        '* History:
-        '* Date      Reason
-        '* 23Nov22   GLOB3-676
         '***************************************************************************
 
         Try
@@ -101,9 +98,6 @@ Public Class clsCycleCountGeneration
         '*     dteGenerationDate - Date
         '*     lDefaultCategoryID - Long
         '*     lPrincipalID - Long
-        '* History:
-        '* Date      Reason
-        '* 23Nov22   GLOB3-676
         '***************************************************************************
 
         Try
