@@ -61,10 +61,10 @@ Partial Public Class clsImport
             Next
             'sometimes there are template columns of like [Principal] whilst the file uses [PrincipalCode/Name]
             If ThisTemplateMap Is Nothing And bAlsoCheckTwin = True Then
-                Dim eTwineFindColumn As enumImportTemplateColumnType = GetObviousTwinColumn(eFindColumn)
+                Dim eTwinFindColumn As enumImportTemplateColumnType = GetObviousTwinColumn(eFindColumn)
                 For Each InitialMap In _TemplateMaps
                     If InitialMap.ColumnType IsNot Nothing Then
-                        If InitialMap.ColumnType.Type = eTwineFindColumn Then
+                        If InitialMap.ColumnType.Type = eTwinFindColumn Then
                             ThisTemplateMap = InitialMap
                         End If
                     End If

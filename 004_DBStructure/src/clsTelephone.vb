@@ -683,8 +683,8 @@ Public Class clsTelephone
 
 			For index = 0 To UBound(typTelephoneArray)
 				With typTelephoneArray(index)
-					Dim vartarParam = typConnection.prmParameters.GetParamClass("TELEPHONE_TYPE", .TelephoneTypeID)
-					If bIsTelephone AndAlso vartarParam.FlagField1 = 0 Then
+					Dim typTelephoneType = typConnection.prmParameters.GetParamClass("TELEPHONE_TYPE", .TelephoneTypeID)
+					If bIsTelephone AndAlso typTelephoneType.FlagField1 = 0 Then
 						cmbComboBox.Items.Add(.TelephoneNo)
 					Else
 						cmbComboBox.Items.Add(.TelephoneNo)
@@ -716,8 +716,8 @@ Public Class clsTelephone
 
 			For index = 0 To UBound(typTelephoneArray)
 				With typTelephoneArray(index)
-					Dim vartarParam = typConnection.prmParameters.GetParamClass("TELEPHONE_TYPE", .TelephoneTypeID)
-					If bIsTelephone AndAlso vartarParam.FlagField1 = 0 Then
+					Dim typTelephoneType = typConnection.prmParameters.GetParamClass("TELEPHONE_TYPE", .TelephoneTypeID)
+					If bIsTelephone AndAlso typTelephoneType.FlagField1 = 0 Then
 						cmbComboBox.Items.Add(.TelephoneNo)
 					Else
 						cmbComboBox.Items.Add(.TelephoneNo)

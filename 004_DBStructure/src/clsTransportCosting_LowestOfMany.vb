@@ -132,9 +132,9 @@ Public Class clsTransportCosting_LowestOfMany
                 Me.CarrierCost = 0
                 clsTransportCostingCommon.RemoveChargeFromSalesOrder(typSalesOrder, clsTransportCostingCommon.GetExtraChargeForFreightCosts(_typConnection), _typConnection)
             Else
-                Dim typSalesOrderballs As LANTAVIA.Entities.cls_SalesOrder = (From typMatch In lstMatches Where typMatch.Index = iCheapestCarrier).First.SalesOrder
-                typSalesOrder.SubcontractorID = typSalesOrderballs.SubcontractorID
-                typSalesOrder.SalesOrderExtraCharges = typSalesOrderballs.SalesOrderExtraCharges.ToArray
+                Dim typCheapestSalesOrder As LANTAVIA.Entities.cls_SalesOrder = (From typMatch In lstMatches Where typMatch.Index = iCheapestCarrier).First.SalesOrder
+                typSalesOrder.SubcontractorID = typCheapestSalesOrder.SubcontractorID
+                typSalesOrder.SalesOrderExtraCharges = typCheapestSalesOrder.SalesOrderExtraCharges.ToArray
                 typRetVal = LANTAVIA.Enums.TrueFalseErrorType.TrueStatus
                 Me.CarrierCost = decCheapestTotalCost
             End If
@@ -234,9 +234,9 @@ Public Class clsTransportCosting_LowestOfMany
 
                 If boolCostCheapestCarrier Then
                     'Store the costings from the cheapest carrier.
-                    Dim typConballs As LANTAVIA.Entities.cls_TMS_Consignment = (From typMatch In lstMatches Where typMatch.Index = iCheapestCarrier).First.Consignment
-                    typConsignment.SubcontractorID = typConballs.SubcontractorID
-                    typConsignment.ConsignmentCosts = typConballs.ConsignmentCosts.Clone
+                    Dim typCheapestConsignment As LANTAVIA.Entities.cls_TMS_Consignment = (From typMatch In lstMatches Where typMatch.Index = iCheapestCarrier).First.Consignment
+                    typConsignment.SubcontractorID = typCheapestConsignment.SubcontractorID
+                    typConsignment.ConsignmentCosts = typCheapestConsignment.ConsignmentCosts.Clone
                 Else
                     Dim lOriginalSubcontractor As Long = typConsignment.SubcontractorID
 
