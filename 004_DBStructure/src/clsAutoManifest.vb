@@ -277,7 +277,7 @@ Public Class clsAutoManifest
                         ' the walk with OnManifestID 0. Any other pickup-or-delivery line leaves
                         ' its manifest ID remembered unless a later line clears it.
                         For Each mlRow In dr.OrderBy(Function(x) x.Field(Of Integer)("ManifestType"))
-                            ' 100047 to allow manifesting of pickups across midnight
+                            ' to allow manifesting of pickups across midnight
                             ' rowConsignments are created off the underlying physical Status 
                             '  but 
                             '  if any manifests are in Depot or Driver status ignore all pickups in a Task, do not look for others
@@ -353,7 +353,7 @@ Public Class clsAutoManifest
                             Case eConsignOperStatus.Pickup  '   = 0
                                 If clsDefVar.GetValue_DefaultValue("DO_NOT_AUTO_MANIFEST_PICKUPS") = clsYesNoVar.Yes(typConnection) Then Continue For
 
-                                ' 100052 - set the Manifest type for a consignment into the dictionary of consignment details
+                                ' set the Manifest type for a consignment into the dictionary of consignment details
                                 conDetails.eManifestType = e_ManifestType.emtPickup
                                 eManJobType = e_ManifestJobType.emjPickup
                             Case Else

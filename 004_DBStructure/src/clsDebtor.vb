@@ -216,7 +216,7 @@ Public Class clsDebtor
                 ' The DECLARE/SET prefix and the INSERT must be sent in one ExecTransaction call.
                 ' A T-SQL variable exists only within its batch.
                 If typDebtor._AutoNumber Then
-                    '214 If Create_Debtor is set to true, then need to run 'DECLARE @DebtorNo...'
+                    'If Create_Debtor is set to true, then need to run 'DECLARE @DebtorNo...'
                     sSQL = sSQL & " DECLARE @DebtorNo AS nvarchar(20) "
                     ' GenerateNumber's result is wrapped in "SET @DebtorNo = (...)", so it must be
                     ' a single scalar SQL expression or subquery. It is evaluated on the server in
@@ -227,7 +227,7 @@ Public Class clsDebtor
                                 & ")"
                 End If
 
-                '190 If Image variable has an image, turn the image to Bytes and save to hashtable, expected to be false
+                'If Image variable has an image, turn the image to Bytes and save to hashtable, expected to be false
                 'Normally there is no image during insertion
                 If typDebtor._LogoHasChanged Then
                     ' The bytes are bound under the same name that the INSERT uses as the Logo
@@ -298,7 +298,7 @@ Public Class clsDebtor
                 bOK = clsDebtorCustomField.SaveDebtorCustomField(typDebtor.CustomFields, typConnection)
             End If
 
-            '067 added for Debtor/Sub-Contractor
+            'added for Debtor/Sub-Contractor
             If bOK Then
                 bOK = clsDebtorSubcontractor.SaveDebtorSubcontractor(typDebtor, typConnection)
             End If
@@ -307,7 +307,7 @@ Public Class clsDebtor
                 bOK = clsDebtorDocumentFormat.SaveDebtorDocumentFormat(typDebtor, typConnection)
             End If
 
-            '214 retrieve the auto-generated debtor no
+            'retrieve the auto-generated debtor no
             If bOK And typDebtor._AutoNumber Then
                 typDebtor.DebtorNo = GetDebtorNo(typDebtor.ID, typConnection)
             End If
@@ -453,12 +453,12 @@ Public Class clsDebtor
                 bOK = typConnection.dbcConnector.ExecTransaction(sSQL)
             End If
 
-            '095 save custom fields
+            'save custom fields
             If bOK And typDebtor.CustomFields.CustomFieldValues.Count > 0 Then
                 bOK = clsDebtorCustomField.SaveDebtorCustomField(typDebtor.CustomFields, typConnection)
             End If
 
-            '067 added for Debtor/Sub-Contractor
+            'added for Debtor/Sub-Contractor
             If bOK Then
                 bOK = clsDebtorSubcontractor.SaveDebtorSubcontractor(typDebtor, typConnection)
             End If
@@ -467,7 +467,7 @@ Public Class clsDebtor
                 bOK = clsDebtorDocumentFormat.SaveDebtorDocumentFormat(typDebtor, typConnection)
             End If
 
-            '214: When the debtor is deactivated, need to deactivate the respective WMS Principal
+            'When the debtor is deactivated, need to deactivate the respective WMS Principal
             If bOK And typDebtor.Active = 0 Then
                 ' Only deactivation is passed on to WMS_Principal rows whose CustomerID is this
                 ' debtor. Reactivating a debtor leaves its principals as they are.
@@ -1057,7 +1057,7 @@ Public Class clsDebtor
                 sSQL = sSQL & ", [CostCentreID] = " & .CostCentreID
                 sSQL = sSQL & ", [DefaultBank] = " & typConnection.dbcConnector.Str2SQL(.DefaultBank)
                 sSQL = sSQL & ", [DefaultBSB] = " & typConnection.dbcConnector.Str2SQL(.DefaultBSB)
-                '214 replace Debtor.TaxApplicableID with TaxTypeID
+                'replace Debtor.TaxApplicableID with TaxTypeID
                 sSQL = sSQL & ", [TaxTypeID] = " & .TaxTypeID
                 sSQL = sSQL & ", [FranchiseID] = " & .FranchiseID
                 sSQL = sSQL & ", [DaysLateAllowed] = " & .DaysLateAllowed
@@ -1072,7 +1072,7 @@ Public Class clsDebtor
                 sSQL = sSQL & ", [InvoiceIntervalID] = " & .InvoiceIntervalID
                 sSQL = sSQL & ", [ConsignmentPricingMethod] = " & .ConsignmentPricingMethod
                 sSQL = sSQL & ", [WeightBasicChargeMethod] = " & .WeightBasicChargeMethod
-                '190 change the logic to insert null from hashtable
+                'change the logic to insert null from hashtable
                 If ._LogoHasChanged Then
                     ' The Logo assignment is added only when the logo changed. Otherwise the
                     ' stored image is kept.
@@ -1218,7 +1218,7 @@ Public Class clsDebtor
                 sSQL = sSQL & ", [CostCentreID] = " & .CostCentreID
                 sSQL = sSQL & ", [DefaultBank] = " & typConnection.dbcConnector.Str2SQL(.DefaultBank)
                 sSQL = sSQL & ", [DefaultBSB] = " & typConnection.dbcConnector.Str2SQL(.DefaultBSB)
-                '214 replace Debtor.TaxApplicableID with TaxTypeID
+                'replace Debtor.TaxApplicableID with TaxTypeID
                 sSQL = sSQL & ", [TaxTypeID] = " & .TaxTypeID
                 sSQL = sSQL & ", [FranchiseID] = " & .FranchiseID
                 sSQL = sSQL & ", [DaysLateAllowed] = " & .DaysLateAllowed
@@ -1391,7 +1391,7 @@ Public Class clsDebtor
                 sSQL = sSQL & ", [CostCentreID] "
                 sSQL = sSQL & ", [DefaultBank] "
                 sSQL = sSQL & ", [DefaultBSB] "
-                '214 replace Debtor.TaxApplicableID with TaxTypeID
+                'replace Debtor.TaxApplicableID with TaxTypeID
                 sSQL = sSQL & ", [TaxTypeID] "
                 sSQL = sSQL & ", [FranchiseID] "
                 sSQL = sSQL & ", [DaysLateAllowed] "
@@ -1461,7 +1461,7 @@ Public Class clsDebtor
                 sSQL = sSQL & " ) "
                 sSQL = sSQL & " VALUES "
                 sSQL = sSQL & " ( "
-                '214 If Create_Debtor is set to true, then using @DebtorNo declared in the function InsertDebtor
+                'If Create_Debtor is set to true, then using @DebtorNo declared in the function InsertDebtor
                 If typDebtor._AutoNumber Then
                     sSQL = sSQL & "  @DebtorNo "
                 Else
@@ -1527,7 +1527,7 @@ Public Class clsDebtor
                 sSQL = sSQL & ", " & .CostCentreID
                 sSQL = sSQL & ", " & typConnection.dbcConnector.Str2SQL(.DefaultBank)
                 sSQL = sSQL & ", " & typConnection.dbcConnector.Str2SQL(.DefaultBSB)
-                '214 replace Debtor.TaxApplicableID with TaxTypeID
+                'replace Debtor.TaxApplicableID with TaxTypeID
                 sSQL = sSQL & ", " & .TaxTypeID
                 sSQL = sSQL & ", " & .FranchiseID
                 sSQL = sSQL & ", " & .DaysLateAllowed
@@ -1689,7 +1689,7 @@ Public Class clsDebtor
             sSQL = sSQL & ", [DefaultBank] "
             sSQL = sSQL & ", [DefaultBSB] "
             sSQL = sSQL & ", [ABN] "
-            '214 replace Debtor.TaxApplicableID with TaxTypeID
+            'replace Debtor.TaxApplicableID with TaxTypeID
             sSQL = sSQL & ", [TaxTypeID] "
             sSQL = sSQL & ", [FranchiseID] "
             sSQL = sSQL & ", [DaysLateAllowed] "
@@ -1713,7 +1713,7 @@ Public Class clsDebtor
             sSQL = sSQL & ", [UseLogoOnDespatchDoc] "
             sSQL = sSQL & ", [DespatchCopyNames] "
             sSQL = sSQL & ", [OverrideDefaultDespatchCopyNames] "
-            '208 change TripID to DeliveryRunID
+            'change TripID to DeliveryRunID
             sSQL = sSQL & ", [DeliveryRunID] "
             sSQL = sSQL & ", [AltCustomerGroupID] "
             sSQL = sSQL & ", [Debtor].[AutoPrintConsignment] "
@@ -1954,7 +1954,7 @@ Public Class clsDebtor
         Dim lEmailTypeID As Long = 0
         Try
 
-            '228 add lExportMailingTypeID In the Scope
+            'add lExportMailingTypeID In the Scope
             lEmailTypeID = clsDebtorCommsDetails.GetDebtorCommsDetails(" WHERE [DebtorID] = " & lDebtorID & " AND ExportMailingTypeID =  " & lExportMailingTypeID, typConnection).EmailTypeID
 
         Catch ex As System.Exception

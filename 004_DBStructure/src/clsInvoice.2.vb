@@ -88,7 +88,7 @@ Partial Public Class clsInvoice
 
                 Select Case lCurrentInvoiceRunType
                     Case eInvoiceRunType.TMS
-                        '17493 Set the TMS Status to billed so it appaers in DocChase
+                        'Set the TMS Status to billed so it appaers in DocChase
                         sSQL = GetSQL_UpdateTMSDocumentStatus(typInvInfo(i).ID, True, lFMS_InvoiceID, typConnection)
 
                     Case eInvoiceRunType.WMS, eInvoiceRunType.BoxClientWMS

@@ -4,15 +4,15 @@ Imports System.Security.Cryptography
 Imports LANTAVIA.Entities
 Imports LANTAVIA.Enums
 Imports LANTAVIA.Interfaces
-Imports System.IO  '1771
-Imports System.Text  '1771
+Imports System.IO
+Imports System.Text
 Imports vb = Microsoft.VisualBasic
 
 Partial Public Class clsServerQueue
 
 #Region "Server Queue Processing functions"
 
-    '1771 Builds the SQL that moves the picked stock of a bulk slip line to its destination
+    ' Builds the SQL that moves the picked stock of a bulk slip line to its destination
     ''' <summary>
     ''' Builds the SQL that moves the picked stock of a bulk slip line to its destination
     ''' </summary>

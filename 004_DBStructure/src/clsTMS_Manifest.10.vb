@@ -49,7 +49,7 @@ Partial Public Class clsTMS_Manifest
 
                 For Each objDR In dtblPreDelivery.Rows
 
-                    '19670 include home deliveries in the update consignment delivery date when Depot Update is enabled 
+                    'include home deliveries in the update consignment delivery date when Depot Update is enabled
                     If objDR("ConsignmentID") > 0 Then
                         ' A consignment can appear on several joined rows. Only its first row
                         ' decides the new date.
