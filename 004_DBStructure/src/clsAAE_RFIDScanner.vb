@@ -1188,7 +1188,7 @@ Public Class clsAAE_RFIDScanner
 
             ' Stops at the first non-empty message, even if it is not the reply to the command
             ' just sent.
-            Do Until i > iCheckCount Or CStr(sMessage) <> ""
+            Do Until i > iCheckCount Or sMessage <> ""
                 If i > 0 Then
                     Thread.Sleep(iSleep)
                 End If
@@ -1198,7 +1198,7 @@ Public Class clsAAE_RFIDScanner
 
             ' Timing out yields a blank message: empty MessageType, so no Cmd_ caller sets
             ' Result.
-            If CStr(sMessage) = "" Then
+            If sMessage = "" Then
                 typMessage = New cls_AAE_RFIDMessage
             Else : typMessage = GetIncomingData(sMessage)
             End If

@@ -81,7 +81,7 @@ Public Class clsBarCodeNumber
                 sPrintChar = Mid(sBarCode, i, 1)
                 ' Val of a non-digit character is 0, so such characters add nothing, and an empty
                 ' string yields 0.
-                lTotCode = lTotCode + Val(CType(sPrintChar, String)) * j
+                lTotCode = lTotCode + Val(sPrintChar) * j
                 j = 4 - j
             Next i
 

@@ -68,7 +68,7 @@ Public Class clsCNQuotePrinting
                     If Not .Tables.Count > 0 = True Then
                         Exit Function
                     Else
-                        sCompleteReportItem = CStr(sStartReportformat)
+                        sCompleteReportItem = sStartReportformat
 
                         ' CompanyInfo and LinesTotal must each exist with at least one row.
                         ' Otherwise the exception goes to the outer handler and nothing is

@@ -300,14 +300,14 @@ Public Class clsMasterBatch
 
                             Dim typNewBCQty As New clsBatchCard.clsForceBatchQty
                             typNewBCQty.ProductID = lstCapacityBreaches(iCBCount).ProductID
-                            typNewBCQty.NewQTY = CDec(NewBCQty)
+                            typNewBCQty.NewQTY = NewBCQty
                             lstNewBCQty.Add(typNewBCQty)
                             bOK = True
                         ElseIf eRetVal = MsgBoxResult.No Then
 
                             Dim typNewBCQty As New clsBatchCard.clsForceBatchQty
                             typNewBCQty.ProductID = lstCapacityBreaches(iCBCount).ProductID
-                            typNewBCQty.NewQTY = CDec(NewBCQtyDown)
+                            typNewBCQty.NewQTY = NewBCQtyDown
                             lstNewBCQty.Add(typNewBCQty)
                             bOK = True
                         Else

@@ -37,7 +37,7 @@ Public Class clsPickJobBatchBin
 						typMFG_PickJobBatchBin.ProductID=CLng(.Item("ProductID"))
 						' ToString turns a DBNull batch into an empty string instead of failing
 						' the cast.
-						typMFG_PickJobBatchBin.SerialBatch=CStr(.Item("SerialBatch").ToString)
+						typMFG_PickJobBatchBin.SerialBatch=.Item("SerialBatch").ToString
 						typMFG_PickJobBatchBin.GradeID=CLng(.Item("GradeID"))
 						' Dates are optional and keep the object's default when NULL. The other
 						' columns are cast without a NULL check.

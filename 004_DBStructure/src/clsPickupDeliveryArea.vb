@@ -37,19 +37,19 @@ Public Class clsPickupDeliveryArea
                 ' The error is reported, and the entity is returned with only the fields set
                 ' before that point.
                 .ID = CLng(typDataRow.Item("ID"))
-                .Code = CStr(typDataRow.Item("Code").ToString())
-                .Description = CStr(typDataRow.Item("Description").ToString())
+                .Code = typDataRow.Item("Code").ToString()
+                .Description = typDataRow.Item("Description").ToString()
                 .DepotID = CLng(typDataRow.Item("DepotID"))
                 .DeliveryZoneID = CLng(typDataRow.Item("DeliveryZoneID"))
-                .Notes = CStr(typDataRow.Item("Notes").ToString())
+                .Notes = typDataRow.Item("Notes").ToString()
                 .Active = CType(typDataRow.Item("Active"), LANTAVIA.Enums.YesNoType)
                 ' LastUpdated is the one nullable column. When it is NULL, the entity keeps its
                 ' default date.
                 If IsDBNull(typDataRow.Item("LastUpdated")) = False Then .LastUpdated = CDate(typDataRow.Item("LastUpdated"))
-                .UserDef1 = CStr(typDataRow.Item("UserDef1").ToString())
-                .UserDef2 = CStr(typDataRow.Item("UserDef2").ToString())
-                .UserDef3 = CStr(typDataRow.Item("UserDef3").ToString())
-                .UserDef4 = CStr(typDataRow.Item("UserDef4").ToString())
+                .UserDef1 = typDataRow.Item("UserDef1").ToString()
+                .UserDef2 = typDataRow.Item("UserDef2").ToString()
+                .UserDef3 = typDataRow.Item("UserDef3").ToString()
+                .UserDef4 = typDataRow.Item("UserDef4").ToString()
                 .OnforwardFlag = CType(typDataRow.Item("OnforwardFlag"), LANTAVIA.Enums.YesNoType)
                 .OnforwarderID = CLng(typDataRow.Item("OnforwarderID"))
                 .DepotFlag = CType(typDataRow.Item("DepotFlag"), LANTAVIA.Enums.YesNoType)
@@ -59,10 +59,10 @@ Public Class clsPickupDeliveryArea
 
                 ' These joined names come through left joins and may be NULL. ToString turns
                 ' DBNull into an empty string.
-                ._DepotCode = CStr(typDataRow.Item("DepotCode").ToString())
-                ._DepotName = CStr(typDataRow.Item("DepotName").ToString())
-                ._DeliveryZoneCode = CStr(typDataRow.Item("DeliveryZoneCode").ToString())
-                ._DeliveryZoneDesc = CStr(typDataRow.Item("DeliveryZoneDescription").ToString())
+                ._DepotCode = typDataRow.Item("DepotCode").ToString()
+                ._DepotName = typDataRow.Item("DepotName").ToString()
+                ._DeliveryZoneCode = typDataRow.Item("DeliveryZoneCode").ToString()
+                ._DeliveryZoneDesc = typDataRow.Item("DeliveryZoneDescription").ToString()
             End With
             typDataRow = Nothing
         Catch ex As Exception

@@ -567,7 +567,7 @@ Public Class clsPrintManifest
                 stbLines.Replace("%LineY2%", dCurrHeight + 1)
 
                 With _dtvView(_iLineCounter)
-                    sUNID = clsDangerousGoodsUNID.MakeUNID(CType(.Item("DGUNIDNumber").ToString, String))
+                    sUNID = clsDangerousGoodsUNID.MakeUNID(.Item("DGUNIDNumber").ToString)
 
                     stbLines.Replace("%UNIDNumber%", HttpUtility.HtmlEncode(sUNID))
                     stbLines.Replace("%ProperShippingDesc%", HttpUtility.HtmlEncode(.Item("DGShippingDesc").ToString))

@@ -413,7 +413,7 @@ Public Class clsPrintPurchaseCreditPickSlip
 
 			stbPage.Append(GetReportXML("DOCUMENT_HEADER", iSectionHeight, typConnection, iHeaderHeight))
 			' A page height on the header template replaces the default of 210.
-			If CDec(iHeaderHeight) > 0 Then _decPageHeight = CDec(iHeaderHeight)
+			If iHeaderHeight > 0 Then _decPageHeight = iHeaderHeight
 			' The reprint marker shows only when the printed flag for this document type is
 			' already set.
 			If (_bDespatchDocket And _typPurchaseCredit.DespatchDocketPrinted) Or

@@ -268,7 +268,7 @@ Public Class clsPrintStockOrderReceipt
             stbHeader.Append(GetReportXML("DocumentHeaderStock", iSectionHeight, iPageHeight))
             ' Only a positive page height from the header format replaces the default page height.
             If iPageHeight > 0 Then
-                _decPageHeight = CDec(iPageHeight)
+                _decPageHeight = iPageHeight
             End If
 
             With _typStockOrder

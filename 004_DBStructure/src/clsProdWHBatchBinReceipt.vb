@@ -285,9 +285,9 @@ Public Class clsProdWHBatchBinReceipt
                         ' change of +30, which clears the row to zero and leaves 20 for dated
                         ' stock. A receipt of 10 against -30 moves the row to -20 and leaves
                         ' nothing over.
-                        If CDec(dSurplus) >= Math.Abs(typBinReceipt.SOHQty) Then
+                        If dSurplus >= Math.Abs(typBinReceipt.SOHQty) Then
                             typBinReceipt.SOHQty = typBinReceipt.SOHQty * -1
-                            dSurplus = CDec(dSurplus) - typBinReceipt.SOHQty
+                            dSurplus = dSurplus - typBinReceipt.SOHQty
                         Else
                             typBinReceipt.SOHQty = typTransaction.Qty
                             dSurplus = 0

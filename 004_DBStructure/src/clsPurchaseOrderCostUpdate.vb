@@ -33,7 +33,7 @@ Public Class clsPurchaseOrderCostUpdate
                     'In LANTAVIA the dataset may have extra column than actual object like PurchaseOrderCostUpdate.Name
                     With dtsDataset.Tables(0).Rows(iRow)
                         typPurchaseOrderCostUpdate.ID = CLng(.Item("ID"))
-                        typPurchaseOrderCostUpdate.UpdateNo = CStr(.Item("UpdateNo").ToString)
+                        typPurchaseOrderCostUpdate.UpdateNo = .Item("UpdateNo").ToString
                         typPurchaseOrderCostUpdate.CreatedByID = CLng(.Item("CreatedByID"))
                         ' A null date leaves the property at its default.
                         If Not IsDBNull(.Item("DateEntered")) Then typPurchaseOrderCostUpdate.DateEntered = CDate(.Item("DateEntered"))
@@ -146,7 +146,7 @@ Public Class clsPurchaseOrderCostUpdate
                     Case TrueFalseErrorType.False
                         ' If the row cannot be read back, UpdateNo keeps its old value and the
                         ' commit still goes ahead.
-                        typPurchaseOrderCostUpdate.UpdateNo = CStr(Def.Tables(0).Rows(0).Item("UpdateNo").ToString)
+                        typPurchaseOrderCostUpdate.UpdateNo = Def.Tables(0).Rows(0).Item("UpdateNo").ToString
                 End Select
             End If
 

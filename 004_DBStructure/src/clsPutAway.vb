@@ -1504,21 +1504,21 @@ Public Class clsPutAway
                 lstDataRowView.Item(x).Item("BinLocationID") = dtsDataset.Tables(0).Rows(lRowIndex).Item("BinLocationID")
                 ' PickedQty and StockQty both become the portion, so the original row now holds
                 ' only what went to this bin.
-                lstDataRowView.Item(x).Item("PickedQty") = CType(decRemainingStockQty, Decimal)
-                lstDataRowView.Item(x).Item("StockQty") = CType(decRemainingStockQty, Decimal)
+                lstDataRowView.Item(x).Item("PickedQty") = decRemainingStockQty
+                lstDataRowView.Item(x).Item("StockQty") = decRemainingStockQty
                 dtvBatchBins.Table.AcceptChanges()
 
                 decStockQty = decStockQty - decRemainingStockQty
                 iBinIndex = 1
                 ' The rest of the quantity goes into new rows, one portion per pass, until nothing
                 ' is left.
-                Do While CType(decStockQty, Decimal) > CType(0, Decimal)
+                Do While decStockQty > 0
                     clsCommonFunctions.DebugWriteline(CStr(decStockQty))
                     ' Each further portion starts as the whole remainder, so pallet size limits
                     ' only the first portion. Example: 250 with ConversionQty 100 into bins with
                     ' capacity 0 gives 100, then 150.
                     decRemainingStockQty = decStockQty
-                    If CType(decRemainingStockQty, Decimal) = CType(0, Decimal) Then
+                    If decRemainingStockQty = 0 Then
                         Exit Do
                     End If
                     iBinIndex += 1
@@ -1696,7 +1696,7 @@ Public Class clsPutAway
                 lPackageID = CType(Val(dtsStockLevel.Tables(0).Rows(x).Item("PackageID").ToString), Long)
                 If Val(lPackageID) > 0 Then
                     If lPackages.Contains(lPackageID) = False Then
-                        lPackages.Add(CType(lPackageID, Long))
+                        lPackages.Add(lPackageID)
 
                     End If
 
@@ -1738,7 +1738,7 @@ Public Class clsPutAway
 
                 ' The summary row takes its other fields from the first line of the package.
                 dtrNewBatchBin = clsCommonFunctions.PopulateNewRow(dtvPackageLines, 0, dtvBatchBins.Table, typConnection)
-                dtrNewBatchBin.Item("StockQty") = CType(decCreatedPackageQty, Decimal)
+                dtrNewBatchBin.Item("StockQty") = decCreatedPackageQty
                 dtrNewBatchBin.Item("PackageID") = CType(lPackages.Item(x), Long)
                 ' Mixed-product packages get ProductID 0. PopulateAllPackageBins later finds bins
                 ' for exactly these rows.

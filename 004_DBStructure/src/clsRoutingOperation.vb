@@ -25,14 +25,14 @@ Public Class clsRoutingOperation
                     tempOperationLine.ID = CLng(.Item("ID"))
                     tempOperationLine.OperationNo = CInt(.Item("OperationNo"))
                     tempOperationLine.WorkCentreID = CLng(.Item("WorkCentreID"))
-                    tempOperationLine.OperationDesc = CStr(.Item("OperationDesc").ToString)
+                    tempOperationLine.OperationDesc = .Item("OperationDesc").ToString
                     tempOperationLine.SetupHours = CDbl(.Item("SetupHours"))
                     tempOperationLine.FabricationHours = CDbl(.Item("FabricationHours"))
                     tempOperationLine.RoutingDetailID = CLng(.Item("RoutingDetailID"))
                     tempOperationLine.BOMNodeID = CLng(.Item("BOMNodeID"))
                     tempOperationLine.ProductID = CLng(.Item("ProductID"))
                     tempOperationLine.Quantity = CDbl(.Item("Quantity"))
-                    tempOperationLine.ProductDesc = CStr(.Item("ProductDesc").ToString)
+                    tempOperationLine.ProductDesc = .Item("ProductDesc").ToString
                     tempOperationLine.ProcessUnitCost = CDbl(.Item("ProcessUnitCost"))
                     tempOperationLine.ProcessTotalCost = CDbl(.Item("ProcessTotalCost"))
                     tempOperationLine.DrawingReference = .Item("DrawingReference")
@@ -41,8 +41,8 @@ Public Class clsRoutingOperation
                     tempOperationLine.UnitCount = CDec(.Item("UnitCount"))
                     tempOperationLine.OperationTypeID = CLng(.Item("OperationTypeID"))
                     tempOperationLine.CommentID = CLng(.Item("CommentID"))
-                    tempOperationLine.BlockText = CStr(.Item("BlockText").ToString)
-                    tempOperationLine.MoveTo = CStr(.Item("MoveTo").ToString)
+                    tempOperationLine.BlockText = .Item("BlockText").ToString
+                    tempOperationLine.MoveTo = .Item("MoveTo").ToString
 
                     ' Work centre columns come from a LEFT JOIN, so they may be DBNull and default
                     ' to 0.
@@ -54,14 +54,14 @@ Public Class clsRoutingOperation
                     If Not IsDBNull(.Item("WorkCentreOverHead")) Then
                         tempOperationLine._WorkCentreOverHead = CDec(.Item("WorkCentreOverHead"))
                     End If
-                    tempOperationLine._ProductCode = CStr(.Item("ProductCode").ToString)
-                    tempOperationLine._WorkCentreCode = CStr(.Item("WorkCentreCode").ToString)
-                    tempOperationLine._OperationType = CStr(.Item("OperationTypeCode").ToString)
+                    tempOperationLine._ProductCode = .Item("ProductCode").ToString
+                    tempOperationLine._WorkCentreCode = .Item("WorkCentreCode").ToString
+                    tempOperationLine._OperationType = .Item("OperationTypeCode").ToString
 
                     ' ReferenceCode is only read for lines that carry a comment. Otherwise it
                     ' keeps its default.
                     If tempOperationLine.CommentID > 0 Then
-                        tempOperationLine._ReferenceCode = CStr(.Item("ReferenceCode").ToString)
+                        tempOperationLine._ReferenceCode = .Item("ReferenceCode").ToString
                     End If
                     ' The query wraps this in isnull, so it is never DBNull here.
                     tempOperationLine._ProductWastagePercent = CDec(.Item("ProductWastagePercent"))

@@ -128,7 +128,7 @@ Partial Public Class clsSalesOrder
                         typSalesOrder.DepositDetails.Details(0)._DueDate = dtDueDate
                         ' The receipt line's closing balance is the debtor balance less this
                         ' deposit. For example, 1000.00 open with a 250.00 deposit gives 750.00.
-                        typSalesOrder.DepositDetails.Details(0)._ClosingBalance = CDec(decClosingBal) - typSalesOrder.DepositDetails.TotalAmount
+                        typSalesOrder.DepositDetails.Details(0)._ClosingBalance = decClosingBal - typSalesOrder.DepositDetails.TotalAmount
                         typSalesOrder.DepositDetails.Details(0)._DebtorID = typSalesOrder.CustomerID
                         ' The whole deposit is placed on the single invoice line, so no
                         ' unallocated cash is carried.

@@ -1924,8 +1924,8 @@ Public Class clsSalesOrderPrint
                                                                                      ctlLabel, _
                                                                                      iInstructionsPos)
 
-                dblInstructionsHeight = CType(sngTextHeight, Double)
-                dblInstructionsWidth = CType(sngTextWidth, Double)
+                dblInstructionsHeight = sngTextHeight
+                dblInstructionsWidth = sngTextWidth
 
                 ' If the text would run past the page, nothing is returned and _bMoreToCome is
                 ' set, so all the instructions move to a new page.

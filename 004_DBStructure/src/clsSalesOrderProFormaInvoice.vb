@@ -720,7 +720,7 @@ Public Class clsSalesOrderProFormaInvoice
                     ' %LineY2% sits 2 above the bottom of the row. For example, y 80 and height 9
                     ' give 87.
                     stbSection.Replace("%LineY2%", CDbl(yLinePosition + dHeight - 2))
-                    stbSection.Replace("%LineHeight%", CDbl(dHeight))
+                    stbSection.Replace("%LineHeight%", dHeight)
 
                     ' A row carried over from the previous page shows the translated continued
                     ' label in place of its quantities.

@@ -32,11 +32,11 @@ Partial Public Class clsStockOrder
                         typStockOrder.PrincipalID = CLng(row.Item("PrincipalID"))
                         typStockOrder.PrincipalManFlag = CType(CInt(row.Item("PrincipalManFlag")), YesNoType)
                         typStockOrder.PrincipalSenderID = CLng(row.Item("PrincipalSenderID"))
-                        typStockOrder.PrincipalName = CStr(row.Item("PrincipalName").ToString)
+                        typStockOrder.PrincipalName = row.Item("PrincipalName").ToString
                         typStockOrder.PrincipalAddressID = CLng(row.Item("PrincipalAddressID"))
-                        typStockOrder.PrincipalContact = CStr(row.Item("PrincipalContact").ToString)
-                        typStockOrder.PrincipalTelephone = CStr(row.Item("PrincipalTelephone").ToString)
-                        typStockOrder.PrincipalFax = CStr(row.Item("PrincipalFax").ToString)
+                        typStockOrder.PrincipalContact = row.Item("PrincipalContact").ToString
+                        typStockOrder.PrincipalTelephone = row.Item("PrincipalTelephone").ToString
+                        typStockOrder.PrincipalFax = row.Item("PrincipalFax").ToString
                         typStockOrder.SupplierID = CLng(row.Item("SupplierID"))
                         typStockOrder.SupplierManFlag = CType(CInt(row.Item("SupplierManFlag")), YesNoType)
                         typStockOrder.SupplierName = row.Item("SupplierName").ToString

@@ -31,8 +31,8 @@ Public Class clsSubcontractorPaymentDetail
 						typSubcontractorPaymentDetail.TypeID = CLng(.Item("TypeID"))
 						' ToString turns a DBNull into an empty string, so NULL notes and totals
 						' load as "".
-						typSubcontractorPaymentDetail.LineNotes = CStr(.Item("LineNotes").ToString)
-						typSubcontractorPaymentDetail.LineTotalCost = CStr(.Item("LineTotalCost").ToString)
+						typSubcontractorPaymentDetail.LineNotes = .Item("LineNotes").ToString
+						typSubcontractorPaymentDetail.LineTotalCost = .Item("LineTotalCost").ToString
 						' The database bit is mapped onto YesNoType; the SQL builders below write
 						' it back with CStr, which gives the enum's underlying number.
 						If CBool(.Item("Override")) = True Then

@@ -40,7 +40,7 @@ Public Class clsTaskColumnMappingHeader
 						.ScheduledTaskID = CType(dtrRow("ScheduledTaskID"), Long)
 						.PrincipalID = CType(dtrRow("PrincipalID"), Long)
 						' ToString turns a NULL FileFormat into an empty string.
-						.FileFormat = CType(dtrRow("FileFormat").ToString, String)
+						.FileFormat = dtrRow("FileFormat").ToString
 						' CreatedDate and LastUpdated may be NULL and then keep the object's
 						' default. The other numeric columns are cast directly and must not be
 						' NULL.

@@ -22,16 +22,16 @@ Public Class clsTaskScheduleDayTime
                             typRetObject.TaskScheduleID = CLng(.Item("TaskScheduleID"))
                             typRetObject.SchedDay = CInt(.Item("SchedDay"))
                             typRetObject.DayOfWeek = CInt(.Item("DayOfWeek"))
-                            typRetObject.TimeFrom = CStr(.Item("TimeFrom").ToString)
-                            typRetObject.TimeTo = CStr(.Item("TimeTo").ToString)
+                            typRetObject.TimeFrom = .Item("TimeFrom").ToString
+                            typRetObject.TimeTo = .Item("TimeTo").ToString
                             typRetObject.ShortMonthDayActionID = .Item("ShortMonthDayActionID")
                             typRetObject.WeekendActionID = .Item("WeekendActionID")
-                            typRetObject._DOW_Code = CStr(.Item("DOWCode").ToString)
-                            typRetObject._DOW_Description = CStr(.Item("DOWDesc").ToString)
+                            typRetObject._DOW_Code = .Item("DOWCode").ToString
+                            typRetObject._DOW_Description = .Item("DOWDesc").ToString
                             typRetObject._DayActionCode = .Item("DayActionCode").ToString
                             typRetObject._DayActionDesc = .Item("DayActionDesc").ToString
-                            typRetObject._WeekendActionCode = CStr(.Item("WeekendActionCode").ToString)
-                            typRetObject._WeekendActionDesc = CStr(.Item("WeekendActionDesc").ToString)
+                            typRetObject._WeekendActionCode = .Item("WeekendActionCode").ToString
+                            typRetObject._WeekendActionDesc = .Item("WeekendActionDesc").ToString
                             ' Val turns blank text into 0, and the query already maps a missing
                             ' lookup row to 0.
                             typRetObject.ValidWeekendAction = CInt(Val(.Item("WeekendActionEnum").ToString))

@@ -92,7 +92,7 @@ Public Class clsTaskScheduleGroups
 
 					' A row with a typed code but no selected group ID rejects the whole save. A
 					' row with an empty code and an ID of 0 is skipped silently.
-					If CStr(.Item("GroupCode").ToString) <> "" And .Item("ScheduledTaskGroupID") = 0 Then
+					If .Item("GroupCode").ToString <> "" And .Item("ScheduledTaskGroupID") = 0 Then
 						' the group code has a value, however a group was not selected from the search/advanced screen
 						typConnection.chlHandler.MLMsg_Handler("stdInvalid", MsgBoxStyle.Exclamation, sGroupCodeHeader)
 						grdReportGroup.Focus()

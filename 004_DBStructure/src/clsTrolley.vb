@@ -38,7 +38,7 @@ Public Class clsTrolley
                         ' Every other column must be non-NULL; a NULL makes the conversion throw.
                         ' Rows already added before the failing one stay in the returned list.
                         typWMS_TrolleyNode.ID = CLng(typDataRow.Item("ID"))
-                        typWMS_TrolleyNode.SerialNo = CStr(typDataRow.Item("SerialNo").ToString)
+                        typWMS_TrolleyNode.SerialNo = typDataRow.Item("SerialNo").ToString
                         typWMS_TrolleyNode.WarehouseID = CLng(typDataRow.Item("WarehouseID"))
                         typWMS_TrolleyNode.DebtorID = CLng(typDataRow.Item("DebtorID"))
                         typWMS_TrolleyNode.ReceiverID = CLng(typDataRow.Item("ReceiverID"))
