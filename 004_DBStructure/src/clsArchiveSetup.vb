@@ -182,11 +182,9 @@ Public Class clsArchiveSetup
     ''' </summary>
     Public Shared Function GetArchiveSetup(ByVal typConnection As IConnectionVars) As cls_ArchiveSetup
         Try
-            Dim typArchiveSetup As cls_ArchiveSetup
             Dim sSQL As String
             sSQL = GetSQL_ArchiveSetup(typConnection)
-            typArchiveSetup = Populate_ArchiveSetup(typConnection.dbcConnector.GetDataSet(sSQL), typConnection)
-            Return typArchiveSetup
+            Return Populate_ArchiveSetup(typConnection.dbcConnector.GetDataSet(sSQL), typConnection)
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, ex, vbCritical)
         End Try

@@ -1482,7 +1482,6 @@ Public Class clsBOM
 			ByVal lRoutingID As Int64,
 			ByVal typConnection As IConnectionVars) As Boolean
 		Try
-			Dim bResult As Boolean
 			Dim strSQL As String = ""
 			' Deletes every line of the product in the BOM, only those on lBOMVersionID when it is
 			' above 0. In the same transaction it clears the product from the routing's
@@ -1498,8 +1497,7 @@ Public Class clsBOM
 			strSQL &= ", ProductDesc = ''"
 			strSQL &= " WHERE RoutingDetailID = " & lRoutingID
 			strSQL &= " AND ProductID = " & lProductID
-			bResult = clsCommonFunctions.CompleteTransaction(typConnection, strSQL)
-			Return bResult
+			Return clsCommonFunctions.CompleteTransaction(typConnection, strSQL)
 		Catch err As Exception
 			typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, err, MsgBoxStyle.Critical)
 			Return False 'Cancel 
@@ -1524,7 +1522,6 @@ Public Class clsBOM
 			ByVal typConnection As clsConnectionVars) As Boolean
 		Try
 			Dim strSQL As String = ""
-			Dim bResult As Boolean
 			' An lLineID above 0 changes that line only. Otherwise every line of the product
 			' changes, narrowed to lBOMVersionID when it is above 0.
 			strSQL &= " UPDATE MFG_BOMProcess "
@@ -1538,8 +1535,7 @@ Public Class clsBOM
 					strSQL &= " AND OtherBOMID = " & lBOMVersionID
 				End If
 			End If
-			bResult = clsCommonFunctions.CompleteTransaction(typConnection, strSQL)
-			Return bResult
+			Return clsCommonFunctions.CompleteTransaction(typConnection, strSQL)
 		Catch err As Exception
 			typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, err, MsgBoxStyle.Critical)
 			Return False

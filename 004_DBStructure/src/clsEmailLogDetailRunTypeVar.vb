@@ -29,8 +29,7 @@ Public Class clsEmailLogDetailRunTypeVar
     Public Shared Function GetEnum(ByVal lID As Long, ByVal typConnection As IConnectionVars) As LANTAVIA.Enums.EnumEmailLogDetailRunType
         ' Reads the entry by lID through its English string value. CType does not check that the
         ' number is a defined enum member.
-        Dim eType As LANTAVIA.Enums.EnumEmailLogDetailRunType = CType(clsParamVar.GetEnum(typConnection, "EMAILLOGDETAIL_RUN_TYPE", lID, ReturnTypes.NumField1, False), LANTAVIA.Enums.EnumEmailLogDetailRunType)
-        Return eType
+        Return CType(clsParamVar.GetEnum(typConnection, "EMAILLOGDETAIL_RUN_TYPE", lID, ReturnTypes.NumField1, False), LANTAVIA.Enums.EnumEmailLogDetailRunType)
     End Function 'GetEnum
 
 End Class 'clsEmailLogDetailRunTypeVar

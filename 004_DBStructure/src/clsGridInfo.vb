@@ -526,10 +526,8 @@ Public Class clsGridInfo
     Private Shared Function DeleteGridInfo(ByVal typGridInfo As cls_GridInfo, ByVal typConnection As IConnectionVars) As Boolean
         Try
             Dim sSQL As String = ""
-            Dim bSuccess As Boolean
             sSQL = GetSQL_Delete_GridInfo(typGridInfo, typConnection)
-            bSuccess = typConnection.dbcConnector.ExecTransaction(sSQL)
-            Return bSuccess
+            Return typConnection.dbcConnector.ExecTransaction(sSQL)
 
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, vbCritical)

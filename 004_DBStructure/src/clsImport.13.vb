@@ -138,9 +138,7 @@ Partial Public Class clsImport
         ''' CreateLookupList also disposes the table the other copy still holds.
         ''' </summary>
         Public Function Clone() As Object Implements ICloneable.Clone
-            Dim r As TemplateColumnType
-            r = DirectCast(Me.MemberwiseClone, TemplateColumnType)
-            Return r
+            Return DirectCast(Me.MemberwiseClone, TemplateColumnType)
         End Function
 
         ''' <summary>

@@ -405,7 +405,6 @@ Partial Public Class clsProduct
             If typProduct.FormulaID = 0 Then Return True
 
             Dim sqlUpdateProcedure As String = ""
-            Dim bResult As Boolean
             ' OverheadHours is Qty / UnitsPerHour and LabourHours multiplies that by
             ' NumberOfPersons, both rounded to 6 places. Example: BaseQty 100 with ConversionQty
             ' 12 gives Qty 1200; at 400 units per hour that is 3 overhead hours, and with 2
@@ -429,8 +428,7 @@ Partial Public Class clsProduct
             sqlUpdateProcedure &= " AND VALLATRO_ProcedureFinProduct.UnitsPerHour > 0 " & vbNewLine
             sqlUpdateProcedure &= " ) AS ProcedureLines ON ProcedureLines.ID = VALLATRO_ProcedureFinProduct.ID " & vbNewLine
             ' On an exception the function falls through and returns False.
-            bResult = typConnection.dbcConnector.ExecTransaction(sqlUpdateProcedure)
-            Return bResult
+            Return typConnection.dbcConnector.ExecTransaction(sqlUpdateProcedure)
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try

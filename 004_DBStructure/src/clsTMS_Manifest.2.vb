@@ -108,7 +108,6 @@ Partial Public Class clsTMS_Manifest
     ''' on its current status, and on the type and status of the line being removed.
     ''' </summary>
     Public Shared Function GetSQL_RemoveAnyStatusTrackingFromManifest(ByVal lstManifestLineID As List(Of Int64), ByVal lManifestFleetID As Int64, ByVal typTrackingParams As clsTrackingParams, ByVal typConnection As IConnectionVars) As String
-        Dim strSQL As String
         Try
 
             Dim strIn As String = ""
@@ -191,8 +190,7 @@ Partial Public Class clsTMS_Manifest
             Return sb.ToString()
         Catch exError As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, exError, vbCritical)
-            strSQL = "EXEC LogCriticalError '" & System.Reflection.MethodInfo.GetCurrentMethod.Name & "'"
-            Return strSQL
+            Return "EXEC LogCriticalError '" & System.Reflection.MethodInfo.GetCurrentMethod.Name & "'"
         End Try
     End Function
     ''' <summary>
