@@ -76,7 +76,7 @@ Public Class clsArchiveTable
 				Dim sSQL As String
 				' Setting an existing row inactive only updates Active, so other edits made to
 				' that row are not saved. A new inactive row is still inserted in full.
-				If ArchiveTable.Active = CType(0, YesNoType) AndAlso ArchiveTable.ID > 0 Then
+				If ArchiveTable.Active = YesNoType.No AndAlso ArchiveTable.ID > 0 Then
 					sSQL = "UPDATE ArchiveTable SET Active = " & 0 & " WHERE ID = " & ArchiveTable.ID
 				ElseIf ArchiveTable.ID > 0 Then
 					sSQL = GetSQL_Update_ArchiveTable(ArchiveTable, typConnection)
@@ -216,7 +216,7 @@ Public Class clsArchiveTable
 			sSQL &= " FROM " & QuoteName(typArchiveTable.TableName)
 			Dim thedsData As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
 			' Only a result of -1 fails the check.
-			If typConnection.dbcConnector.DatasetIsEmpty(thedsData) = CType(-1, TrueFalseErrorType) Then
+			If typConnection.dbcConnector.DatasetIsEmpty(thedsData) = TrueFalseErrorType.Error Then
 				typConnection.chlHandler.MLMsg_Handler("clsArchiveTable_1", vbExclamation, {typArchiveTable.TableName, typConnection.dbcConnector.GetErrorException.Message})
 				Return False
 			End If
@@ -227,7 +227,7 @@ Public Class clsArchiveTable
 			If typArchiveTable.ParentTableName <> "" Then
 				sSQL = "SELECT TOP 1 " & QuoteName(typArchiveTable.ParentFieldName) & " FROM " & QuoteName(typArchiveTable.ParentTableName)
 				thedsData = typConnection.dbcConnector.GetDataSet(sSQL)
-				If typConnection.dbcConnector.DatasetIsEmpty(thedsData) = CType(-1, TrueFalseErrorType) Then
+				If typConnection.dbcConnector.DatasetIsEmpty(thedsData) = TrueFalseErrorType.Error Then
 					typConnection.chlHandler.MLMsg_Handler("clsArchiveTable_2", vbExclamation, {typArchiveTable.TableName, typConnection.dbcConnector.GetErrorException.Message})
 					Return False
 				End If

@@ -135,13 +135,13 @@ Partial Public Class clsBatchCard
                     ' Forced and Hold on the parent take priority over the extra-ID list. With a
                     ' list the master batch waits for its cards, otherwise it is scheduled.
                     If typParentBatch.StatusID = clsBatchCardStatusVar.GetValue(eBatchCardStatus.Forced, typConnection, ReturnTypes.ID) Then
-                        typMasterBatch.StatusID = clsParamVar.GetID(typConnection, "MASTER_BATCH_STATUS", eMasterBatchStatus.Forced, CType(4, ReturnTypes), False)
+                        typMasterBatch.StatusID = clsParamVar.GetID(typConnection, "MASTER_BATCH_STATUS", eMasterBatchStatus.Forced, ReturnTypes.NumField1, False)
                     ElseIf typParentBatch.StatusID = clsBatchCardStatusVar.GetValue(eBatchCardStatus.Hold, typConnection, ReturnTypes.ID) Then
-                        typMasterBatch.StatusID = clsParamVar.GetID(typConnection, "MASTER_BATCH_STATUS", eMasterBatchStatus.Hold, CType(4, ReturnTypes), False)
+                        typMasterBatch.StatusID = clsParamVar.GetID(typConnection, "MASTER_BATCH_STATUS", eMasterBatchStatus.Hold, ReturnTypes.NumField1, False)
                     ElseIf lstExtraMasterBatchIDs IsNot Nothing Then
-                        typMasterBatch.StatusID = clsParamVar.GetID(typConnection, "MASTER_BATCH_STATUS", eMasterBatchStatus.Awaiting_Batch_Cards, CType(4, ReturnTypes), False)
+                        typMasterBatch.StatusID = clsParamVar.GetID(typConnection, "MASTER_BATCH_STATUS", eMasterBatchStatus.Awaiting_Batch_Cards, ReturnTypes.NumField1, False)
                     Else
-                        typMasterBatch.StatusID = clsParamVar.GetID(typConnection, "MASTER_BATCH_STATUS", eMasterBatchStatus.Scheduled, CType(4, ReturnTypes), False)
+                        typMasterBatch.StatusID = clsParamVar.GetID(typConnection, "MASTER_BATCH_STATUS", eMasterBatchStatus.Scheduled, ReturnTypes.NumField1, False)
                     End If
                     ReDim typMasterBatch.BatchLines(-1)
                     blnSuccess = clsMasterBatch.InsertVALLATRO_MasterBatch(typMasterBatch, lstUseFormWorkCentres, typConnection, True, lstExtraMasterBatchIDs, lTopMostMasterBatchID, False, Nothing, Nothing, Nothing, 0)

@@ -271,7 +271,7 @@ Public Class clsBatchCardProduct
 
             If typBatchCard.FinishedProducts.Count = 0 Then Return True
 
-            bolIsProduced = (typBatchCard.StatusID = clsParamVar.GetID(typConnection, "BATCH_CARD_STATUS", eBatchCardStatus.Produced, CType(4, LANTAVIA.Enums.ReturnTypes), False))
+            bolIsProduced = (typBatchCard.StatusID = clsParamVar.GetID(typConnection, "BATCH_CARD_STATUS", eBatchCardStatus.Produced, LANTAVIA.Enums.ReturnTypes.NumField1, False))
 
             For I = 0 To typBatchCard.FinishedProducts.Count - 1
                 ' The parent ID is stamped before the SQL is built so new lines on a new card get

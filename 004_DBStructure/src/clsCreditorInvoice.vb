@@ -1244,10 +1244,10 @@ Public Class clsCreditorInvoice
             ' Subcontractor-referenced and manifest-referenced invoices get extra cleanup,
             ' matched on DocReferenceTypeID. Other types get none.
             Select Case typInvoice.DocReferenceTypeID
-                Case clsCreditorInvoiceTypeVar.GetValue(e_Creditor_Invoice_Type.SubcontractorReference, CType(6, ReturnTypes), typConnection)
+                Case clsCreditorInvoiceTypeVar.GetValue(e_Creditor_Invoice_Type.SubcontractorReference, ReturnTypes.ID, typConnection)
                     sSQL &= clsSubcontractorPaymentFunction.GetSQL_CancelSubcontractorPaymentByInvoiceID(lInvoiceID, typConnection)
 
-                Case clsCreditorInvoiceTypeVar.GetValue(e_Creditor_Invoice_Type.Manifest, CType(6, ReturnTypes), typConnection)
+                Case clsCreditorInvoiceTypeVar.GetValue(e_Creditor_Invoice_Type.Manifest, ReturnTypes.ID, typConnection)
                     sSQL &= clsManifestInvoicingFunction.GetSQL_UpdateManifestFinancialStatus(typInvoice.DocReferenceID, eSubcontractorPaymentStatus.Not_Invoiced, typConnection)
 
                 Case Else

@@ -249,14 +249,14 @@ Partial Public Class clsCustomerOrder
                        & "WHERE ID = " & typCustomerOrder.ConsignmentID
                 ' A consignment whose physical status equals the ID returned for -1 is excluded.
                 ' When no row comes back, nothing is cancelled and bResult stays True.
-                strSQL = strSQL & " AND PhysicalStatusID <> " & clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", -1, CType(4, ReturnTypes), False)
+                strSQL = strSQL & " AND PhysicalStatusID <> " & clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", -1, ReturnTypes.NumField1, False)
 
                 dtsMain = typConnection.dbcConnector.GetDataSet(strSQL)
                 Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsMain)
                     Case TrueFalseErrorType.Error
                         typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
                     Case TrueFalseErrorType.False
-                        Select Case clsParamVar.GetEnum(typConnection, "CONSIGN_FIN_STATUS", dtsMain.Tables(0).Rows(0)("FinancialStatusID"), CType(4, ReturnTypes), False)
+                        Select Case clsParamVar.GetEnum(typConnection, "CONSIGN_FIN_STATUS", dtsMain.Tables(0).Rows(0)("FinancialStatusID"), ReturnTypes.NumField1, False)
                             ' A consignment that is in accounts, reprocessed or posted is not
                             ' cancelled. Setting bResult False fails the whole reversal, which
                             ' rolls it back when this method owns the transaction.
@@ -269,7 +269,7 @@ Partial Public Class clsCustomerOrder
                                 typConnection.chlHandler.MLMsg_Handler("clsCustomerOrder_15", MsgBoxStyle.Exclamation, strConno, strOrder)
                                 bResult = False
                             Case Else
-                                bResult = clsConsignment.UpdateConsigmmentStatus(typCustomerOrder.ConsignmentID, CType(-1, eConsignOperStatus), typConnection, CType(-1, eConsignFinStatus), True, False, Date.MinValue, -1)
+                                bResult = clsConsignment.UpdateConsigmmentStatus(typCustomerOrder.ConsignmentID, eConsignOperStatus.Cancelled, typConnection, eConsignFinStatus.Cancelled, True, False, Date.MinValue, -1)
                                 ' The link between order and consignment is cleared on both sides,
                                 ' and only after the status update succeeds.
                                 If bResult Then
@@ -342,7 +342,7 @@ Partial Public Class clsCustomerOrder
 
             ' A record lock on the order blocks the reversal and shows the lock message. An error
             ' from the lock check refuses without a message.
-            Select Case clsRecordLock.CheckLock(CLng(Val(typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", CType(5, SearchParam_Types), 33, CType(6, SearchParam_SortByTypes)))), typCustomerOrder.ID, False, typConnection, strMsg, "", 0)
+            Select Case clsRecordLock.CheckLock(CLng(Val(typConnection.prmParameters.GetParamID("RECORD_LOCK_TYPE", SearchParam_Types.NumField1, 33, SearchParam_SortByTypes.ID))), typCustomerOrder.ID, False, typConnection, strMsg, "", 0)
                 Case TrueFalseErrorType.Error
                     Return False
                 Case TrueFalseErrorType.True
@@ -367,12 +367,12 @@ Partial Public Class clsCustomerOrder
             End If
 
             'if in accounts then should not be changed
-            If typCustomerOrder.FinancialStatusID = clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_FINANCIAL_STATUS", eCustOrdFinancialStatus.In_Accounts, CType(4, ReturnTypes), False) Then
+            If typCustomerOrder.FinancialStatusID = clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_FINANCIAL_STATUS", eCustOrdFinancialStatus.In_Accounts, ReturnTypes.NumField1, False) Then
                 typConnection.chlHandler.MLMsg_Handler("ReverseCustomerOrder_4", MsgBoxStyle.Exclamation, typCustomerOrder.OrderNo & "-" & typCustomerOrder.BackOrderNo)
                 Return False
             End If
             'if Posted then should not be changed
-            If typCustomerOrder.FinancialStatusID = clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_FINANCIAL_STATUS", eCustOrdFinancialStatus.Posted, CType(4, ReturnTypes), False) Then
+            If typCustomerOrder.FinancialStatusID = clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_FINANCIAL_STATUS", eCustOrdFinancialStatus.Posted, ReturnTypes.NumField1, False) Then
                 typConnection.chlHandler.MLMsg_Handler("ReverseCustomerOrder_10", MsgBoxStyle.Exclamation, typCustomerOrder.OrderNo & "-" & typCustomerOrder.BackOrderNo)
                 Return False
             End If
@@ -406,12 +406,12 @@ Partial Public Class clsCustomerOrder
             If typCustomerOrder.DeliveryRequired = LANTAVIA.Enums.YesNoType.Yes Then
                 'TMS Consignment
                 Dim strWhere As String = "WHERE CustomerOrderID = " & typCustomerOrder.ID _
-                                         & " AND PhysicalStatusID <> " & clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", -1, CType(4, ReturnTypes), False)
+                                         & " AND PhysicalStatusID <> " & clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", -1, ReturnTypes.NumField1, False)
                 typConsignment = clsConsignment.GetConsignment(strWhere, typConnection, False, False)
                 ' An ID of 0 means no consignment matched the filter, so the delivery checks are
                 ' skipped.
                 If typConsignment.ID > 0 Then
-                    Select Case clsParamVar.GetEnum(typConnection, "CONSIGN_OPER_STATUS", typConsignment.PhysicalStatusID, CType(4, ReturnTypes), False)
+                    Select Case clsParamVar.GetEnum(typConnection, "CONSIGN_OPER_STATUS", typConsignment.PhysicalStatusID, ReturnTypes.NumField1, False)
                         ' A consignment that is in transit, out on delivery or part delivered
                         ' always blocks the reversal.
                         Case eConsignOperStatus.IN_TRANSIT, eConsignOperStatus.OUT_ON_DELIVERY, eConsignOperStatus.PART_DELIVERD
@@ -422,8 +422,8 @@ Partial Public Class clsCustomerOrder
                             strSQL = "SELECT TOP 1 TMS_Manifest.ID FROM TMS_ManifestLine "
                             strSQL = strSQL & " INNER JOIN TMS_Manifest ON TMS_Manifest.ID = TMS_ManifestLine.ManifestID "
                             strSQL = strSQL & " WHERE ConsignmentID = " & typConsignment.ID
-                            strSQL = strSQL & " AND TMS_Manifest.StatusID <> " & clsParamVar.GetID(typConnection, "MANIFEST_STATUS", 0, CType(4, ReturnTypes), False)
-                            strSQL = strSQL & " AND TMS_ManifestLine.LineStatusID <> " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.DNL, CType(4, ReturnTypes), False)
+                            strSQL = strSQL & " AND TMS_Manifest.StatusID <> " & clsParamVar.GetID(typConnection, "MANIFEST_STATUS", 0, ReturnTypes.NumField1, False)
+                            strSQL = strSQL & " AND TMS_ManifestLine.LineStatusID <> " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.DNL, ReturnTypes.NumField1, False)
 
                             dtsMain = typConnection.dbcConnector.GetDataSet(strSQL)
                             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsMain)
@@ -464,7 +464,7 @@ Partial Public Class clsCustomerOrder
                         typConnection.chlHandler.MLMsg_Handler("frmCustomerOrder_87", MsgBoxStyle.Exclamation, typCustomerOrder.OrderNo & "-" & typCustomerOrder.BackOrderNo)
                         Return False
                     End If
-                    Select Case clsParamVar.GetEnum(typConnection, "STOCK_ORDER_STATUS", typStockOrder.StatusID, CType(4, ReturnTypes), False)
+                    Select Case clsParamVar.GetEnum(typConnection, "STOCK_ORDER_STATUS", typStockOrder.StatusID, ReturnTypes.NumField1, False)
                         ' These two statuses pass; every other status is refused.
                         Case eStockOrderStatus.AUTO_CREATED, eStockOrderStatus.PENDING
                         Case Else

@@ -433,7 +433,7 @@ Public Class clsCustomerOrderPickSlip
                 bLoadFormats = True
             Else
                 _lAltFieldID = lCustGroupOrCreditorID
-                _typAltFormatLink = typConnection.prmParameters.GetParamClass("ALT_CUSTOMERORDER_FORMAT_LINK", CType(4, SearchParam_SortByTypes), CStr(lCustGroupOrCreditorID))
+                _typAltFormatLink = typConnection.prmParameters.GetParamClass("ALT_CUSTOMERORDER_FORMAT_LINK", SearchParam_SortByTypes.NumField1, CStr(lCustGroupOrCreditorID))
             End If
 
             If _typAltFormatLink.ID = 0 Then

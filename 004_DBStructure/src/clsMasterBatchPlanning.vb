@@ -149,14 +149,14 @@ Public Class clsMasterBatchPlanning
                 _typProdPlanDefaults = New clsDefaultValueVar(typConnection, "PRODUCTION_PLANNING")
             End If
 
-            _lMasterBatch_RecLockType = clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", 155, CType(4, ReturnTypes), False)
-            _lBatchCard_RecLockType = clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", 105, CType(4, ReturnTypes), False)
-            _lWorkCentreBusyScheduling_RecLockType = clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", 177, CType(4, ReturnTypes), False)
-            _lWorkCentreEdit_RecLockType = clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", 95, CType(4, ReturnTypes), False)
+            _lMasterBatch_RecLockType = clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", 155, ReturnTypes.NumField1, False)
+            _lBatchCard_RecLockType = clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", 105, ReturnTypes.NumField1, False)
+            _lWorkCentreBusyScheduling_RecLockType = clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", 177, ReturnTypes.NumField1, False)
+            _lWorkCentreEdit_RecLockType = clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", 95, ReturnTypes.NumField1, False)
 
             _typAdvance = New clsBatchPlanAdvanceDays(typConnection)
 
-            If Val(_typProdPlanDefaults.GetValue("CONSECUTIVE_SCHEDULING", CType(1, EnumReturnValue))) = clsYesNoVar.GetValue(typConnection, CType(1, YesNoType), CType(6, ReturnTypes)) Then
+            If Val(_typProdPlanDefaults.GetValue("CONSECUTIVE_SCHEDULING", EnumReturnValue.DefaultValue)) = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.ID) Then
                 ' This flag is set before any caller code runs. Assigning ScheduleFlags later
                 ' replaces it unless the caller ORs into the current value.
                 Me.ScheduleFlags = Me.ScheduleFlags Or eBatchSchedulingFlags.ScheduleConsecutively
@@ -1091,8 +1091,8 @@ Public Class clsMasterBatchPlanning
                                         alBatchDetails(CInt(iInner)).lStatusID = dsData.Tables(0).Rows(CInt(iOuter))("StatusID")
                                         alBatchDetails(CInt(iInner)).dCompletedQty = dsData.Tables(0).Rows(CInt(iOuter))("QtyCompleted")
 
-                                        Dim sIsBlend As String = clsParamVar.GetValue(typConnection, "PRODUCT_GROUP_FORMULA", CType(4, ReturnTypes), alBatchDetails(CInt(iInner)).lProductGroupID, CType(12, ReturnTypes), False, False)
-                                        Dim sIsPreWeigh As String = clsParamVar.GetValue(typConnection, "PRODUCT_GROUP_FORMULA", CType(4, ReturnTypes), alBatchDetails(CInt(iInner)).lProductGroupID, CType(11, ReturnTypes), False, False)
+                                        Dim sIsBlend As String = clsParamVar.GetValue(typConnection, "PRODUCT_GROUP_FORMULA", ReturnTypes.NumField1, alBatchDetails(CInt(iInner)).lProductGroupID, ReturnTypes.FlagField3, False, False)
+                                        Dim sIsPreWeigh As String = clsParamVar.GetValue(typConnection, "PRODUCT_GROUP_FORMULA", ReturnTypes.NumField1, alBatchDetails(CInt(iInner)).lProductGroupID, ReturnTypes.FlagField2, False, False)
 
                                         ' The product group parameter marks blend and pre-weigh
                                         ' only when its value is exactly 1.

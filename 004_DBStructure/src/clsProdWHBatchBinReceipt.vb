@@ -375,7 +375,7 @@ Public Class clsProdWHBatchBinReceipt
                                                 typBinReceipt = New LANTAVIA.Entities.cls_WMS_ProdWHBatchBinReceipt
                                                 typBinReceipt.ProdWHBatchBinID = typProdWHBatchBin.ID
                                                 typBinReceipt.ReceiptDate = dr.Item("ReceiptDate")
-                                                typBinReceipt.ReferenceTypeID = clsParamVar.GetID(typConnection, "STOCK_TRANSACTION_TYPE", CInt(StockTransType.Sale_Despatch), CType(4, LANTAVIA.Enums.ReturnTypes), False)
+                                                typBinReceipt.ReferenceTypeID = clsParamVar.GetID(typConnection, "STOCK_TRANSACTION_TYPE", CInt(StockTransType.Sale_Despatch), LANTAVIA.Enums.ReturnTypes.NumField1, False)
                                                 typBinReceipt.SOHQty = dr.Item("Quantity")
                                                 bAns = SaveProdWHBatchBinReceipt(typBinReceipt, typTransaction, typConnection)
                                                 If Not bAns Then Return False
@@ -409,7 +409,7 @@ Public Class clsProdWHBatchBinReceipt
                     typBinReceipt.ReceiptDate = typTransaction.DocumentDate
                     typBinReceipt.ReferenceID = typTransaction.ReferenceID
                     typBinReceipt.ReferenceDetailLineID = typTransaction.ReferenceDetailLineID
-                    typBinReceipt.ReferenceTypeID = clsParamVar.GetID(typConnection, "STOCK_TRANSACTION_TYPE", typTransaction.TransactionType, CType(4, LANTAVIA.Enums.ReturnTypes), False)
+                    typBinReceipt.ReferenceTypeID = clsParamVar.GetID(typConnection, "STOCK_TRANSACTION_TYPE", typTransaction.TransactionType, LANTAVIA.Enums.ReturnTypes.NumField1, False)
                     bAns = SaveProdWHBatchBinReceipt(typBinReceipt, typTransaction, typConnection)
             End Select
 
@@ -534,7 +534,7 @@ Public Class clsProdWHBatchBinReceipt
                 Case StockTransType.Sale_Despatch 'There can only be one receipt link per despatch detail because of the ReferenceDetailLineID
                     'Look for the BinReceipt to which the despatched stock is linked
                     sConditionStr = "WHERE ProdWHBatchBinID = " & typProdWHBatchBin.ID & " AND ReferenceID = " & typTransaction.ReferenceID
-                    sConditionStr += " AND ReferenceTypeID = " & clsParamVar.GetID(typConnection, "STOCK_TRANSACTION_TYPE", typTransaction.TransactionType, CType(4, LANTAVIA.Enums.ReturnTypes), False)
+                    sConditionStr += " AND ReferenceTypeID = " & clsParamVar.GetID(typConnection, "STOCK_TRANSACTION_TYPE", typTransaction.TransactionType, LANTAVIA.Enums.ReturnTypes.NumField1, False)
 
                     sSQLString = GetSQL_WMS_ProdWHBatchBinReceipt(typConnection, sConditionStr)
                     dtsTemp = typConnection.dbcConnector.GetDataSet(sSQLString)
@@ -645,7 +645,7 @@ Public Class clsProdWHBatchBinReceipt
                 typTemp.ReceiptDate = Today
                 ' The reference type is that of Manufacturing_Consumption whatever the despatch
                 ' type.
-                typTemp.ReferenceTypeID = clsParamVar.GetID(typConnection, "STOCK_TRANSACTION_TYPE", StockTransType.Manufacturing_Consumption, CType(4, LANTAVIA.Enums.ReturnTypes), False)
+                typTemp.ReferenceTypeID = clsParamVar.GetID(typConnection, "STOCK_TRANSACTION_TYPE", StockTransType.Manufacturing_Consumption, LANTAVIA.Enums.ReturnTypes.NumField1, False)
                 typTemp.SOHQty = decRemaining * -1
                 decRemaining = 0
                 lstBinReceipts.Add(typTemp)

@@ -689,7 +689,7 @@ Public Class clsPurchaseOrderCostDetail
             Dim dtbCosts As DataSet
             ' This value is matched against P_Cost.NumField7 below to choose the default cost set
             ' when no template is selected.
-            Dim lValueRemoveCostId As Long = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, CType(6, ReturnTypes))
+            Dim lValueRemoveCostId As Long = clsYesNoVar.GetValue(typConnection, YesNoType.Yes, ReturnTypes.ID)
             Dim sSQL As String = ""
             Dim sSearchClause As String
             sSearchClause = " WHERE PurchaseOrderID = " & typPurchaseOrder.ID

@@ -276,7 +276,7 @@ Public Class clsSalesOrderPrinting : Implements IDisposable
             ' Shared and loaded only while it is still 0, and Dispose does not clear it, so it is
             ' read once.
             If _lCreditNoteTypeID = 0 Then
-                _lCreditNoteTypeID = Val(typConnection.prmParameters.GetParamID("INVOICE_RECORD_TYPE", CType(5, SearchParam_Types), 2, CType(6, SearchParam_SortByTypes)))
+                _lCreditNoteTypeID = Val(typConnection.prmParameters.GetParamID("INVOICE_RECORD_TYPE", SearchParam_Types.NumField1, 2, SearchParam_SortByTypes.ID))
             End If
 
 

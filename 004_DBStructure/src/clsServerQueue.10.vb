@@ -399,7 +399,7 @@ Partial Public Class clsServerQueue
                     Case LANTAVIA.Enums.TrueFalseErrorType.False
                         For Each drQueue As DataRow In dsQueue.Tables(0).Rows
                             Dim typShortPickLine As New cls_ServerQueue()
-                            typShortPickLine.ReferenceTypeEnum = CType(10, eServerQueueReferenceType)
+                            typShortPickLine.ReferenceTypeEnum = eServerQueueReferenceType.SalesOrder
                             typShortPickLine.ReferenceID = drQueue("ID")
 
                             lstRePriceList.Add(typShortPickLine)
