@@ -139,14 +139,14 @@ Public Class clsSendSMS_MessageMedia
 
                 ' The header status is the same whether or not the send worked; only the line
                 ' statuses differ. All statements run as one newline-separated batch.
-                sSQL = "UPDATE SMSLog SET LastUpdated = GetDate(), StatusID = " & CStr(clsParamVar.GetID(typConnection, "EMAILLOG_STATUS", 3, 4, False)) & " WHERE ID = " & Line.ID & vbCrLf
+                sSQL = "UPDATE SMSLog SET LastUpdated = GetDate(), StatusID = " & CStr(clsParamVar.GetID(typConnection, "EMAILLOG_STATUS", 3, ReturnTypes.NumField1, False)) & " WHERE ID = " & Line.ID & vbCrLf
                 For Each smsLogLine As LANTAVIA.Entities.cls_SMSLogLine In Line.SMSLogLines
                     sSQL &= "UPDATE SMSLogLine SET LastUpdated = GetDate(), StatusID = "
                     If bSend Then
-                        sSQL &= CStr(clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", 1, 4, False))
+                        sSQL &= CStr(clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", 1, ReturnTypes.NumField1, False))
                         sSQL &= ", ExternalMessageID = " & typConnection.dbcConnector.Str2SQL(smsLogLine.ExternalMessageID)
                     Else
-                        sSQL &= CStr(clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", 5, 4, False))
+                        sSQL &= CStr(clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", 5, ReturnTypes.NumField1, False))
                         sSQL &= ", ErrorMessage = " & typConnection.dbcConnector.Str2SQL(sErrMsg)
                     End If
                     sSQL &= " WHERE ID = " & smsLogLine.ID & vbCrLf
@@ -263,15 +263,15 @@ Public Class clsSendSMS_MessageMedia
         ' Status is updated only when the log row exists and all three document IDs are non-zero.
         If DocumentTypeID = 0 Or DocumentID = 0 Or DocumentID_2 = 0 Then Return
 
-        Dim iEmailExportType As EnumEmailAndExportType = CType(clsParamVar.GetEnum(typConnection, "EXPORT_MAILING_TYPE", DocumentTypeID, 4, False), EnumEmailAndExportType)
+        Dim iEmailExportType As EnumEmailAndExportType = CType(clsParamVar.GetEnum(typConnection, "EXPORT_MAILING_TYPE", DocumentTypeID, ReturnTypes.NumField1, False), EnumEmailAndExportType)
 
         Select Case iEmailExportType
 
             Case EnumEmailAndExportType.Manifest
 
                 ' Manifest documents use MANIFEST_SMS_STATUS entries 1 (sent) and 0 (failed).
-                Dim NewStatus As Long = CLng(If(bSent, clsParamVar.GetID(typConnection, "MANIFEST_SMS_STATUS", 1, 4, False),
-                                                 clsParamVar.GetID(typConnection, "MANIFEST_SMS_STATUS", 0, 4, False)))
+                Dim NewStatus As Long = CLng(If(bSent, clsParamVar.GetID(typConnection, "MANIFEST_SMS_STATUS", 1, ReturnTypes.NumField1, False),
+                                                 clsParamVar.GetID(typConnection, "MANIFEST_SMS_STATUS", 0, ReturnTypes.NumField1, False)))
                 Try
                     Dim sSQL As String = ""
                     ' change the status of the manifestline with ID = DocumentID_2
@@ -290,8 +290,8 @@ Public Class clsSendSMS_MessageMedia
             Case EnumEmailAndExportType.Transport
                 ' Transport documents call the same procedure but with entries 2 (sent) and 3
                 ' (failed).
-                Dim NewStatus As Long = CLng(If(bSent, clsParamVar.GetID(typConnection, "MANIFEST_SMS_STATUS", 2, 4, False),
-                                                    clsParamVar.GetID(typConnection, "MANIFEST_SMS_STATUS", 3, 4, False)))
+                Dim NewStatus As Long = CLng(If(bSent, clsParamVar.GetID(typConnection, "MANIFEST_SMS_STATUS", 2, ReturnTypes.NumField1, False),
+                                                    clsParamVar.GetID(typConnection, "MANIFEST_SMS_STATUS", 3, ReturnTypes.NumField1, False)))
                 Try
                     Dim sSQL As String = ""
                     ' change the status of the manifestline with ID = DocumentID_2

@@ -54,8 +54,8 @@ Public Class clsSendSMS_Twilio
                     End Try
                 Next smsLogLine
 
-                Dim htParameters As New Hashtable From {{"@LogStatusID", clsParamVar.GetID(typConnection, "EMAILLOG_STATUS", 3, 4, False)}, {"@LogID", Line.ID}, {"@ErrorMessage", sErrMsg},
-                                                        {"@LineStatusID", clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", If(bSend, 1, 5), 4, False)}}
+                Dim htParameters As New Hashtable From {{"@LogStatusID", clsParamVar.GetID(typConnection, "EMAILLOG_STATUS", 3, ReturnTypes.NumField1, False)}, {"@LogID", Line.ID}, {"@ErrorMessage", sErrMsg},
+                                                        {"@LineStatusID", clsParamVar.GetID(typConnection, "EMAILLOGDETAIL_STATUS", If(bSend, 1, 5), ReturnTypes.NumField1, False)}}
                 sSQL = "UPDATE SMSLog SET LastUpdated = GetDate(), StatusID = @LogStatusID WHERE ID = @LogID" & vbCrLf
                 For Each smsLogLine As cls_SMSLogLine In Line.SMSLogLines
                     sSQL &= "UPDATE SMSLogLine SET LastUpdated = GetDate(), StatusID = @LineStatusID"

@@ -65,7 +65,7 @@ Partial Public Class clsServerQueue
             ' picked and put-away quantities through instead.
             Dim blnPicked As Boolean = typServerQueue.ActionEnum = 42
             If blnPicked Then
-                typStockMovement.StatusID = clsParamVar.GetID(typConnection, "STOCK_MOVEMENT_STATUS", 2, 4, False)
+                typStockMovement.StatusID = clsParamVar.GetID(typConnection, "STOCK_MOVEMENT_STATUS", 2, ReturnTypes.NumField1, False)
             End If
 
             strSQL.Clear()
@@ -194,7 +194,7 @@ Partial Public Class clsServerQueue
 
             'Check the status is still at a valid stage.
             Dim typBulkPickStatusType As Integer = clsParamVar.GetEnum(typConnection, "SALES_ORDER_PHYSICAL_STATUS", typBulkPickSLip._StatusID _
-                                                                    , 4, False)
+                                                                    , ReturnTypes.NumField1, False)
             ' Picking is allowed only at status enums 3 and 4, and only by the user the slip is
             ' assigned to.
             Select Case typBulkPickStatusType
@@ -224,7 +224,7 @@ Partial Public Class clsServerQueue
             strSQL.AppendLine(" DELETE SalesOrderBatchDetail FROM SalesOrderBatchDetail ")
             strSQL.AppendLine(" INNER JOIN SalesOrder ON SalesOrder.ID = SalesOrderBatchDetail.SalesOrderID ")
             strSQL.AppendLine(" WHERE SalesOrder.BulkPickSlipID = " & llBulkPickSlipID & " And QtyShipped <> 0 ")
-            strSQL.AppendLine(" And SalesOrder.OperationalStatusID <> " & clsParamVar.GetID(typConnection, "SALES_ORDER_PHYSICAL_STATUS", 8, 4, False))
+            strSQL.AppendLine(" And SalesOrder.OperationalStatusID <> " & clsParamVar.GetID(typConnection, "SALES_ORDER_PHYSICAL_STATUS", 8, ReturnTypes.NumField1, False))
             ' Batch detail rows with QtyOrdered 0 exist only because of picking, so they are
             ' deleted. Rows with an ordered quantity are kept and zeroed by the next statement.
             strSQL.AppendLine(" And SalesOrderBatchDetail.QtyOrdered = 0 ")
@@ -234,12 +234,12 @@ Partial Public Class clsServerQueue
             strSQL.AppendLine(" FROM SalesOrderBatchDetail ")
             strSQL.AppendLine(" INNER JOIN SalesOrder On SalesOrder.ID = SalesOrderBatchDetail.SalesOrderID ")
             strSQL.AppendLine(" WHERE SalesOrder.BulkPickSlipID = " & llBulkPickSlipID & " And (QtyShipped <> 0 Or QtyPicked <> 0) ")
-            strSQL.AppendLine(" And SalesOrder.OperationalStatusID <> " & clsParamVar.GetID(typConnection, "SALES_ORDER_PHYSICAL_STATUS", 8, 4, False))
+            strSQL.AppendLine(" And SalesOrder.OperationalStatusID <> " & clsParamVar.GetID(typConnection, "SALES_ORDER_PHYSICAL_STATUS", 8, ReturnTypes.NumField1, False))
 
             strSQL.AppendLine(" DELETE SalesOrderPackage FROM SalesOrderPackage ")
             strSQL.AppendLine(" INNER JOIN SalesOrder On SalesOrder.ID = SalesOrderPackage.SalesOrderID ")
             strSQL.AppendLine(" WHERE SalesOrder.BulkPickSlipID = " & llBulkPickSlipID)
-            strSQL.AppendLine(" And SalesOrder.OperationalStatusID <> " & clsParamVar.GetID(typConnection, "SALES_ORDER_PHYSICAL_STATUS", 8, 4, False))
+            strSQL.AppendLine(" And SalesOrder.OperationalStatusID <> " & clsParamVar.GetID(typConnection, "SALES_ORDER_PHYSICAL_STATUS", 8, ReturnTypes.NumField1, False))
 
             ' Without partial backorders the backorder quantity resets to 0; otherwise the whole
             ' QtyOrdered is back-ordered again until the new pick is saved.
@@ -251,7 +251,7 @@ Partial Public Class clsServerQueue
             strSQL.AppendLine(" FROM SalesOrderLine ")
             strSQL.AppendLine(" INNER JOIN SalesOrder ON SalesOrder.ID = SalesOrderLine.SalesOrderID ")
             strSQL.AppendLine(" WHERE SalesOrder.BulkPickSlipID = " & llBulkPickSlipID)
-            strSQL.AppendLine(" And SalesOrder.OperationalStatusID <> " & clsParamVar.GetID(typConnection, "SALES_ORDER_PHYSICAL_STATUS", 8, 4, False))
+            strSQL.AppendLine(" And SalesOrder.OperationalStatusID <> " & clsParamVar.GetID(typConnection, "SALES_ORDER_PHYSICAL_STATUS", 8, ReturnTypes.NumField1, False))
 
             strSQL.AppendLine(" UPDATE SalesOrderBulkSlip SET ShortPickFlag = " & typBulkPickSLip.ShortPickFlag)
             strSQL.AppendLine(", LastUserID = " & typServerQueue.UserID)
@@ -303,15 +303,15 @@ Partial Public Class clsServerQueue
             ' and reserves the shipped stock. Every other action goes through the dispatch and
             ' pick procedure instead.
             If blnUpdated = True And typServerQueue.ActionEnum = 45 Then
-                strSQL.Append(" UPDATE SalesOrder SET OperationalStatusID = " & clsParamVar.GetID(typConnection, "SALES_ORDER_PHYSICAL_STATUS", 4, 4, False))
+                strSQL.Append(" UPDATE SalesOrder SET OperationalStatusID = " & clsParamVar.GetID(typConnection, "SALES_ORDER_PHYSICAL_STATUS", 4, ReturnTypes.NumField1, False))
                 strSQL.Append(", AssignedToID = 0 ")
                 strSQL.Append(", LastUpdated = getdate() ")
                 strSQL.Append(" WHERE BulkPickSlipID = " & llBulkPickSlipID)
-                strSQL.AppendLine(" And SalesOrder.OperationalStatusID <> " & clsParamVar.GetID(typConnection, "SALES_ORDER_PHYSICAL_STATUS", 8, 4, False))
+                strSQL.AppendLine(" And SalesOrder.OperationalStatusID <> " & clsParamVar.GetID(typConnection, "SALES_ORDER_PHYSICAL_STATUS", 8, ReturnTypes.NumField1, False))
                 blnUpdated = typConnection.dbcConnector.ExecTransaction(strSQL.ToString)
                 strSQL.Clear()
 
-                strSQL.Append(" UPDATE SalesOrderBulkSlip SET StatusID = " & clsParamVar.GetID(typConnection, "SALES_ORDER_PHYSICAL_STATUS", 4, 4, False))
+                strSQL.Append(" UPDATE SalesOrderBulkSlip SET StatusID = " & clsParamVar.GetID(typConnection, "SALES_ORDER_PHYSICAL_STATUS", 4, ReturnTypes.NumField1, False))
                 strSQL.Append(", AssignedToID = 0 ")
                 strSQL.Append(", LastUpdated = GetDate() ")
                 strSQL.AppendLine(" WHERE ID = " & llBulkPickSlipID)
@@ -343,7 +343,7 @@ Partial Public Class clsServerQueue
                 strSQL.Append(", LastUpdated = getdate() ")
                 strSQL.AppendLine(" FROM SalesOrder ")
                 strSQL.AppendLine(" WHERE SalesOrder.BulkPickSlipID = " & llBulkPickSlipID)
-                strSQL.AppendLine(" AND SalesOrder.OperationalStatusID <> " & clsParamVar.GetID(typConnection, "SALES_ORDER_PHYSICAL_STATUS", 8, 4, False))
+                strSQL.AppendLine(" AND SalesOrder.OperationalStatusID <> " & clsParamVar.GetID(typConnection, "SALES_ORDER_PHYSICAL_STATUS", 8, ReturnTypes.NumField1, False))
                 If blnUpdated Then blnUpdated = typConnection.dbcConnector.ExecTransaction(strSQL.ToString)
                 strSQL.Clear()
                 If typBulkPickSLip.Notes <> "" Then
