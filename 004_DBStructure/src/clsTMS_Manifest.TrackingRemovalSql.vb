@@ -108,7 +108,6 @@ Partial Public Class clsTMS_Manifest
     ''' on its current status, and on the type and status of the line being removed.
     ''' </summary>
     Public Shared Function GetSQL_RemoveAnyStatusTrackingFromManifest(ByVal lstManifestLineID As List(Of Int64), ByVal lManifestFleetID As Int64, ByVal typTrackingParams As clsTrackingParams, ByVal typConnection As IConnectionVars) As String
-        Dim strSQL As String
         Try
 
             Dim strIn As String = ""
@@ -152,7 +151,6 @@ Partial Public Class clsTMS_Manifest
             sb.AppendLine("    WHEN MTRK.ManifestType IN(" & e_TrackingLocation.Delivery & "," & e_TrackingLocation.Collection & ") THEN ")
             sb.AppendLine("       " & typTrackingParams.ReadyStatusID)
 
-            ''' Start of DPDEV-775 ''''
 
             sb.AppendLine("    WHEN MTRK.ManifestType = " & e_TrackingLocation.Remove & " THEN ")
             sb.AppendLine("       " & clsParamVar.GetID(typConnection, "TRACKING_STATUS", e_TrackingStatus.DEPOT_RUN_COMPLETED, ReturnTypes.NumField1, False))
@@ -167,7 +165,6 @@ Partial Public Class clsTMS_Manifest
             sb.AppendLine("       " & typTrackingParams.ReadyStatusID)
             sb.AppendLine("    WHEN MTRK.ManifestType IN(" & e_TrackingLocation.Deliver & ", " & e_TrackingLocation.Runsheet & ", " & e_TrackingLocation.Collect & ") THEN ")
 
-            ''' End of DPDEV-775 ''''
 
             sb.AppendLine("       " & typTrackingParams.ReadyStatusID)
             sb.AppendLine("    ELSE ")
@@ -193,8 +190,7 @@ Partial Public Class clsTMS_Manifest
             Return sb.ToString()
         Catch exError As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, exError, vbCritical)
-            strSQL = "EXEC LogCriticalError '" & System.Reflection.MethodInfo.GetCurrentMethod.Name & "'"
-            Return strSQL
+            Return "EXEC LogCriticalError '" & System.Reflection.MethodInfo.GetCurrentMethod.Name & "'"
         End Try
     End Function
     ''' <summary>
