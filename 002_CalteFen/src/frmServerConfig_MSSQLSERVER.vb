@@ -42,8 +42,8 @@ Public Class frmServerConfig_MSSQLSERVER
 				.Databases(0).PortNo = Val(txtDBServerPort.Text.Trim)
 				' Username and password are not trimmed, so surrounding spaces are kept. The
 				' password may be empty.
-				.Databases(0).UserName = txtDBServerUsername.Text  '#Issue 23, original format
-				.Databases(0).Password = txtDBServerPassword.Text  '#Issue 23, original format
+				.Databases(0).UserName = txtDBServerUsername.Text  ' original format
+				.Databases(0).Password = txtDBServerPassword.Text  ' original format
 				.Databases(0).DatabaseName = txtDatabaseName.Text.Trim
 
 				' The checks run in form order. The first failure shows a message, focuses that
@@ -177,7 +177,7 @@ Public Class frmServerConfig_MSSQLSERVER
 					txtDBServerIP_Server.Text = .Databases(0).ServerIPAddress
 					txtDBServerPort.Text = .Databases(0).PortNo
 					txtDBServerUsername.Text = .Databases(0).UserName
-					txtDBServerPassword.Text = .Databases(0).Password  '#Issue 23, original format
+					txtDBServerPassword.Text = .Databases(0).Password  ' original format
 					txtDatabaseName.Text = .Databases(0).DatabaseName
 				End With
 			End If
