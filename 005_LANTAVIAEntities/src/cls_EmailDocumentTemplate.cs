@@ -25,7 +25,7 @@ namespace LANTAVIA.Entities
         public String Sender { get; set; } = "";    // Char(500) Sender
         public String CCEmail { get; set; } = "";     // Char(500) CC        
         public String BCCEmail { get; set; } = "";     // Char(500) BCC       
-        public String ReplyTo { get; set; } = ""; //010624#1 Char(500) ReplyTo        
+        public String ReplyTo { get; set; } = ""; // Char(500) ReplyTo        
         public String Subject { get; set; } = "";     // Char(500) Subject
         public string Note { get; set; } = "";    // Char(1000) Note
         /// <summary>
@@ -48,7 +48,7 @@ namespace LANTAVIA.Entities
         public Int32 UseSender { get; set; } // Int UseSender
         public Int32 UseSenderCC { get; set; } // int UseSenderCC
         public Int32 UseSenderBCC { get; set; } // int UseSenderBCC
-        public YesNoType SendAsOneEmail { get; set; } // 260524#2 INT SendAsOneEmail
+        public YesNoType SendAsOneEmail { get; set; } // INT SendAsOneEmail
         /// <summary>
         /// The template bodies are kept in StringBuilders in memory but stored as binary columns,
         /// so they are converted when loaded and saved.

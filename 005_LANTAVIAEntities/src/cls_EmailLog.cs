@@ -55,7 +55,7 @@ namespace LANTAVIA.Entities
         public string CC { get; set; } = ""; // database: CC (char)
         public string BCC { get; set; } = ""; // database: BCC (char)
         public long TypeID { get; set; } = 0; // database: TypeID (bigint)
-        public string ReplyTo { get; set; } = ""; //010624#1 Char(500) ReplyTo
+        public string ReplyTo { get; set; } = ""; // Char(500) ReplyTo
         public string RefNo { get; set; } = ""; // database: RefNo (char)
         public System.DateTime LastUpdated { get; set; } = DateTime.MinValue; // database: LastUpdated (datetime)
         public Int64 LastUserID { get; set; } = 0; // database: LastUserID (bigint)
@@ -78,7 +78,7 @@ namespace LANTAVIA.Entities
         /// DateTime.MinValue means no time has been set yet.
         /// </summary>
         public DateTime ScheduleTime { get; set; } = DateTime.MinValue; // database: ScheduleTime (datetime)        
-        public YesNoType SendAsOneEmail { get; set; } = YesNoType.No; //0 = No (default), 1 = Yes. Only use when multiple receipients and no master cc's defined (040723#2 INT SendAsOneEmail)
+        public YesNoType SendAsOneEmail { get; set; } = YesNoType.No; //0 = No (default), 1 = Yes. Only use when multiple receipients and no master cc's defined (INT SendAsOneEmail)
 
         //joined fields
         public Int32 _HeaderEmailAndExportType { get; set; } //INT EmailAndExportType, joined column from EmailLogHeader
@@ -150,7 +150,7 @@ namespace LANTAVIA.Entities
         /// No initialiser, so this is null until loaded.
         /// </summary>
         public byte[] Attachment { get; set; } // database: Attachment (image mapped to byte())
-        public string _Attachment_VarName { get; set; } //040723#3 Save attachment with variable name in currency format varname . '_size'
+        public string _Attachment_VarName { get; set; } // Save attachment with variable name in currency format varname . '_size'
 
         #endregion
 

@@ -11,11 +11,11 @@ namespace LANTAVIA.Entities
     [cls_Sync.Table("Employee", IsSync = true, SyncType = "lantaviaSync.cls_Sync")]
     public class cls_Employee : cls_Sync
     {
-        // 010824#3: Added attributes to implement sync in Entities project
+        // Added attributes to implement sync in Entities project
         #region DB Fields
 
         [cls_Sync.Field(Sync = false)]     // ID                      
-        public Int64 ID { get; set; } = 0; //260419#14 Int64 ID
+        public Int64 ID { get; set; } = 0; // Int64 ID
         [cls_Sync.Field(Sync = true)]     // EmployeeNo                        
         public string EmployeeNo { get; set; } = "";        
         [cls_Sync.Field(Sync = true)]     // Name   

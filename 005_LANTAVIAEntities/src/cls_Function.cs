@@ -13,9 +13,9 @@ namespace LANTAVIA.Entities
         #region DB FIELDS
 
         [cls_Sync.Field(Sync = false)]     // ID                        
-        public Int64 ID { get; set; } = 0; //260419#17 Int64 ID
+        public Int64 ID { get; set; } = 0; // Int64 ID
         [cls_Sync.Field(Sync = true)]     // SortingPosition                     
-        public Int64 SortingPosition { get; set; } = 0; //260419#17 Int64 SortingPosition
+        public Int64 SortingPosition { get; set; } = 0; // Int64 SortingPosition
         [cls_Sync.Field(Sync = true)]     // Code
         public String Code { get; set; } = string.Empty;
         [cls_Sync.Field(Sync = true)]     // Description                         
@@ -30,14 +30,14 @@ namespace LANTAVIA.Entities
         /// exist in the target database before the child is synced.
         /// </summary>
         [cls_Sync.Field(Sync = true, DependantClass = "LANTAVIA.Entities.cls_Function", GUIDLookup = true, GUIDLookupTable = "Function")]     // ParentID            
-        public Int64 ParentID { get; set; } = 0; //260419#17 Int64 ParentID
+        public Int64 ParentID { get; set; } = 0; // Int64 ParentID
         [cls_Sync.Field(Sync = true)]     // LastUpdated                      
-        public DateTime LastUpdated { get; set; } //260419#17 DateTime LastUpdated
+        public DateTime LastUpdated { get; set; } // DateTime LastUpdated
         /// <summary>
         /// IgnoreValidation lets this row sync even when the user lookup is not resolved.
         /// </summary>
         [cls_Sync.Field(Sync = true, DependantClass = "LANTAVIA.Entities.cls_User", GUIDLookup = true, GUIDLookupTable = "User", IgnoreValidation = true)]     // UserID           
-        public Int64 UserID { get; set; } = 0; //260419#17 Int64 UserID
+        public Int64 UserID { get; set; } = 0; // Int64 UserID
         
         /// <summary>
         /// Underscored flags are runtime state only and are never synced.

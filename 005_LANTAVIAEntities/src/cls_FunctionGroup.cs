@@ -9,11 +9,11 @@ namespace LANTAVIA.Entities
     [cls_Sync.Table("FunctionGroup", IsSync = true, SyncType = "lantaviaSync.cls_Sync")]
     public class cls_FunctionGroup : cls_Sync
     {
-        // 010824#3: Added attributes to implement sync in Entities project
+        // Added attributes to implement sync in Entities project
         #region DB Fields
 
         [cls_Sync.Field(Sync = false)]     // ID                      
-        public Int64 ID { get; set; } = 0; //260419#22 Int64 ID         
+        public Int64 ID { get; set; } = 0; // Int64 ID         
         [cls_Sync.Field(Sync = true)]     // Code                      
         public String Code { get; set; } = "";
         [cls_Sync.Field(Sync = true)]     // Description              
@@ -41,11 +41,11 @@ namespace LANTAVIA.Entities
     [cls_Sync.Table("Function_FunctionGroup", IsSync = true, SyncType = "lantaviaSync.cls_Sync")]
     public class cls_Function_FunctionGroup : cls_Sync
     {
-        // 010824#3: Added attributes to implement sync in Entities project
+        // Added attributes to implement sync in Entities project
         #region DB Fields
 
         [cls_Sync.Field(Sync = false)]     // ID                          
-        public Int64 ID { get; set; } = 0; //260419#24 Int64 ID
+        public Int64 ID { get; set; } = 0; // Int64 ID
         [cls_Sync.Field(Sync = true, DependantClass = "LANTAVIA.Entities.cls_Function", GUIDLookup = true, GUIDLookupTable = "Function")]     // FunctionID          
         public Int64 FunctionID { get; set; } = 0; //Int64 FunctionID
         [cls_Sync.Field(Sync = true, DependantClass = "LANTAVIA.Entities.cls_FunctionGroup", GUIDLookup = true, GUIDLookupTable = "FunctionGroup")]     // FunctionGroupID           

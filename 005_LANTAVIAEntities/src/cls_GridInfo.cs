@@ -13,7 +13,7 @@ namespace LANTAVIA.Entities
         #region DB Fields
 
         [cls_Sync.Field(Sync = false)]     // ID                        
-        public Int64 ID { get; set; } = 0; //260419#41 Int64 ID
+        public Int64 ID { get; set; } = 0; // Int64 ID
         [cls_Sync.Field(Sync = true)]     // Name                                  
         public String Name { get; set; } = "";
         [cls_Sync.Field(Sync = true)]     // DBFieldName                                  
@@ -25,15 +25,15 @@ namespace LANTAVIA.Entities
         /// ReadonlyFlag start at the YesNoType value 0.
         /// </summary>
         [cls_Sync.Field(Sync = true)]     // FieldType                                 
-        public Int32 FieldType { get; set; } //260419#41 Int FieldType
+        public Int32 FieldType { get; set; } // Int FieldType
         [cls_Sync.Field(Sync = true)]     // Position                                  
-        public Int32 Position { get; set; } //260419#41 Int Position
+        public Int32 Position { get; set; } // Int Position
         [cls_Sync.Field(Sync = true)]     // ColWidth                             
-        public Int32 ColWidth { get; set; } //260419#41 Int ColWidth
+        public Int32 ColWidth { get; set; } // Int ColWidth
         [cls_Sync.Field(Sync = true)]     // FixedWidth                              
-        public YesNoType FixedWidth { get; set; } //260419#41 Int FixedWidth
+        public YesNoType FixedWidth { get; set; } // Int FixedWidth
         [cls_Sync.Field(Sync = true)]     // Alignment                              
-        public Int32 Alignment { get; set; } //260419#41 Int Alignment
+        public Int32 Alignment { get; set; } // Int Alignment
         [cls_Sync.Field(Sync = true)]     // Format                                  
         public String Format { get; set; } = "";
         /// <summary>
@@ -42,23 +42,23 @@ namespace LANTAVIA.Entities
         [cls_Sync.Field(Sync = true)]     // WebColWidth                                  
         public String WebColWidth { get; set; } = "";
         [cls_Sync.Field(Sync = true)]     // Search_Type                              
-        public Int32 Search_Type { get; set; } //260419#41 Int Search_Type
+        public Int32 Search_Type { get; set; } // Int Search_Type
         [cls_Sync.Field(Sync = true)]     // Search_IsDefault                              
-        public Int32 Search_IsDefault { get; set; } //260419#41 Int Search_IsDefault
+        public Int32 Search_IsDefault { get; set; } // Int Search_IsDefault
         [cls_Sync.Field(Sync = true)]     // Search_Category                              
-        public Int32 Search_Category { get; set; } //260419#41 Int Search_Category
+        public Int32 Search_Category { get; set; } // Int Search_Category
         [cls_Sync.Field(Sync = true)]     // IsWideColumn                              
-        public Int32 IsWideColumn { get; set; } //260419#41 Int IsWideColumn
+        public Int32 IsWideColumn { get; set; } // Int IsWideColumn
         [cls_Sync.Field(Sync = true)]     // IsReferenceField                              
-        public Int32 IsReferenceField { get; set; } //260419#41 Int IsReferenceField
+        public Int32 IsReferenceField { get; set; } // Int IsReferenceField
         [cls_Sync.Field(Sync = true)]     // ParameterName                                  
         public String ParameterName { get; set; } = "";
         [cls_Sync.Field(Sync = true)]     // IsDisplayingCode                              
-        public Int32 IsDisplayingCode { get; set; } //260419#41 Int IsDisplayingCode
+        public Int32 IsDisplayingCode { get; set; } // Int IsDisplayingCode
         [cls_Sync.Field(Sync = true)]     // SummaryType                              
-        public Int32 SummaryType { get; set; } //260419#41 Int SummaryType
+        public Int32 SummaryType { get; set; } // Int SummaryType
         [cls_Sync.Field(Sync = true)]     // ReadonlyFlag                             
-        public YesNoType ReadonlyFlag { get; set; } //260419#41 Int ReadonlyFlag
+        public YesNoType ReadonlyFlag { get; set; } // Int ReadonlyFlag
         [cls_Sync.Field(Sync = true)]     // MenuName                                  
         public String MenuName { get; set; } = "";
         [cls_Sync.Field(Sync = true)]     // URLFormat                                  

@@ -9,11 +9,11 @@ namespace LANTAVIA.Entities
     [cls_Sync.Table("HelpText", IsSync = true, SyncType = "lantaviaSync.cls_Sync")]
     public class cls_HelpText : cls_Sync
     {
-        // 010824#3: Added attributes to implement sync in Entities project
+        // Added attributes to implement sync in Entities project
         #region DB Fields
 
         [cls_Sync.Field(Sync = false)]     // ID                      
-        public Int64 ID { get; set; } = 0; //260426#37 Int64 ID
+        public Int64 ID { get; set; } = 0; // Int64 ID
         [cls_Sync.Field(Sync = true)]     // ControlName                        
         public String ControlName { get; set; } = "";
         /// <summary>
@@ -33,7 +33,7 @@ namespace LANTAVIA.Entities
         /// elsewhere.
         /// </summary>
         [cls_Sync.Field(Sync = true)]     // LastUserId                      
-        public Int64 LastUserId { get; set; } = 0; //260426#37 Int64 LastUserId      
+        public Int64 LastUserId { get; set; } = 0; // Int64 LastUserId      
         
         #endregion
     }

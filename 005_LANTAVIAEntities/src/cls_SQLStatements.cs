@@ -11,11 +11,11 @@ namespace LANTAVIA.Entities
     public class cls_SQLStatements : cls_Sync, ICloneable
     {
 
-        // 010824#3: Added attributes to implement sync in Entities project
+        // Added attributes to implement sync in Entities project
         #region DB Fields
 
         [cls_Sync.Field(Sync = false)]     // ID                              
-        public Int64 ID { get; set; } = 0; //260426#34 Int64 ID
+        public Int64 ID { get; set; } = 0; // Int64 ID
         [cls_Sync.Field(Sync = true)]     // Name              
         public String Name { get; set; } = string.Empty;
         [cls_Sync.Field(Sync = true)]     // SQL_Statement              
@@ -32,7 +32,7 @@ namespace LANTAVIA.Entities
         [cls_Sync.Field(Sync = true)]     // LastUpdated                     
         public DateTime LastUpdated { get; set; }
         [cls_Sync.Field(Sync = true, DependantClass = "LANTAVIA.Entities.cls_User", GUIDLookup = true, GUIDLookupTable = "User")]     // UserID                
-        public Int64 UserID { get; set; } = 0; //260426#34 Int64 UserID
+        public Int64 UserID { get; set; } = 0; // Int64 UserID
         [cls_Sync.Field(Sync = true)]     // IncludeSummary              
         public YesNoType IncludeSummary { get; set; } = YesNoType.No;
         [cls_Sync.Field(Sync = true)]     // IsModified             
