@@ -4,7 +4,7 @@ Imports LANTAVIA.Entities
 Imports LANTAVIA.Enums
 
 ''' <summary>
-''' Transport (job 24) on the stand-in: a consignment booked through the program's save, numbered
+''' Transport on the stand-in: a consignment booked through the program's save, numbered
 ''' and read back, arrives at its depot and is split into its items, which go onto a new linehaul
 ''' manifest; both are read back. A consignment of two lines is priced from its customer's price
 ''' card and costed for its carrier on the seed's pricing and costing codes, and so is a manifest.
@@ -13,11 +13,11 @@ Imports LANTAVIA.Enums
 ''' reference and a carrier's paid postage are read back; a proof of pickup is recorded, and one
 ''' without its reason note refused.
 ''' </summary>
-Public Class TransportJobTests
+Public Class TransportTests
 
     <Fact>
     Public Sub ArrivedConsignment_IsSplitIntoItems_ThatGoOntoANewNumberedManifest()
-        StartOnNewDatabase("TransportJobTest")
+        StartOnNewDatabase("TransportTest")
         Dim typTracking As New clsTrackingParams(gtypConnection)
         Assert.NotEqual(typTracking.ReadyStatusID, typTracking.ScheduledStatusID)
 

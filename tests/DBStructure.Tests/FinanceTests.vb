@@ -3,16 +3,16 @@ Imports LANTAVIA.Entities
 Imports LANTAVIA.Enums
 
 ''' <summary>
-''' Finance (job 26): general journals saved and posted to the GL's monthly and yearly movements;
+''' Finance: general journals saved and posted to the GL's monthly and yearly movements;
 ''' debtor invoices and credit notes saved and posted to the debtors ledger; invoice runs; creditor
 ''' invoices entered and posted; cash receipts; debtor journals posted; bank reconciliations saved
 ''' with their lines; GL budget files imported. Each test starts the client on a new database.
 ''' </summary>
-Public Class FinanceJobTests
+Public Class FinanceTests
 
     <Fact>
     Public Sub PostJournal_MovesTheGLOnce_LeavesAnUnbalancedJournalUnposted_AndReverseBacksItOut()
-        StartWithNewDatabase("FinanceJobTest")
+        StartWithNewDatabase("FinanceTest")
 
         ' The GL set-up a user enters first (beside the year and its periods): two accounts, a location.
         With gtypConnection.dbcConnector

@@ -3,13 +3,13 @@ Imports LANTAVIA.Entities
 Imports LANTAVIA.Enums
 
 ''' <summary>
-''' Warehouse (job 25) from the client's start: a warehouse and its bins, a product's stock in a bin
+''' Warehouse from the client's start: a warehouse and its bins, a product's stock in a bin
 ''' put in by a stock adjustment and taken out by the despatch of a picked customer order that the
 ''' server's queue runs, stock orders, put-away, stocktake, and customer orders cancelled and
-''' repriced; each test on a stand-in database of its own (WarehouseJobTestN) with the seed user
+''' repriced; each test on a stand-in database of its own (WarehouseTestN) with the seed user
 ''' logged in.
 ''' </summary>
-Public Class WarehouseJobTests
+Public Class WarehouseTests
 
     Private Shared _iTest As Integer
 
@@ -17,7 +17,7 @@ Public Class WarehouseJobTests
 
     Public Sub New()
         _iTest += 1
-        Dim sDatabase As String = "WarehouseJobTest" & _iTest
+        Dim sDatabase As String = "WarehouseTest" & _iTest
         StartWithNewDatabase(sDatabase)
         Assert.True(gsecSecurity.Login("admin", "admin", False))
 

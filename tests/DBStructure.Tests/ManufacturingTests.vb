@@ -2,16 +2,16 @@ Imports Client
 Imports LANTAVIA.Entities
 
 ''' <summary>
-''' Manufacturing (job 27) on the stand-in, through the client's connection: a bill of materials
+''' Manufacturing on the stand-in, through the client's connection: a bill of materials
 ''' saved as its tree and read back with its sub-assemblies expanded, a batch card of a formula with
 ''' the card of its made ingredient, batch cards planned in their work centre's shifts, a production
 ''' line's schedule generated from its cycle, a job with its parts and operations, a formula's costs
 ''' and a product's lab tests and QA property values.
 ''' </summary>
-Public Class ManufacturingJobTests
+Public Class ManufacturingTests
 
     Public Sub New()
-        StartWithNewDatabase("ManufacturingJobTest")
+        StartWithNewDatabase("ManufacturingTest")
     End Sub
 
     ''' <summary>A product as the product screen leaves it; bMake marks one that is made here.</summary>

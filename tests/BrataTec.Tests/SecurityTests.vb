@@ -5,7 +5,7 @@ Imports Client
 ''' database, admin logged in, each screen opened through the menu (frmMenu.GetMenuForm), its
 ''' fields filled and its buttons pressed. Messages are suppressed and read back from the handler.
 ''' </summary>
-Public Class SecurityJobTests
+Public Class SecurityTests
     Implements IDisposable
 
     Private ReadOnly _sFolder As String = AppDomain.CurrentDomain.BaseDirectory

@@ -2,11 +2,11 @@ Imports Client
 Imports LANTAVIA.Enums
 
 ''' <summary>
-''' Messaging (job 28) through the client's connection: a document template queued in the e-mail
+''' Messaging through the client's connection: a document template queued in the e-mail
 ''' log for a debtor, then made into the debtor's e-mail as the server's mail pass does; a
 ''' consignment event made into a notification for the debtor's event set-up.
 ''' </summary>
-Public Class MessagingJobTests
+Public Class MessagingTests
 
     Private Shared _iTest As Integer
     Private ReadOnly _lDebtorID As Long
@@ -17,7 +17,7 @@ Public Class MessagingJobTests
     ''' </summary>
     Public Sub New()
         _iTest += 1
-        Dim sDatabase As String = "MessagingJobTest" & _iTest
+        Dim sDatabase As String = "MessagingTest" & _iTest
         StartWithNewDatabase(sDatabase)
         Assert.True(gsecSecurity.Login("admin", "admin", False))
 
@@ -225,7 +225,7 @@ Public Class MessagingJobTests
         ' The rows changed since the last sync, carried to the other database in the sync's wrapper as JSON.
         Dim typChanged As New LANTAVIA.Entities.cls_Sync.SyncResultWrapper With {.Data = typConfig.SyncConfigClassMethod.GetDataToSync(gtypConnection, typConfig, 0, Guid.Empty, 0, New List(Of LANTAVIA.Entities.cls_Sync.SyncFilter), typConfig.LastGetSyncDateTime, False)}
         typChanged = Newtonsoft.Json.JsonConvert.DeserializeObject(Of LANTAVIA.Entities.cls_Sync.SyncResultWrapper)(Newtonsoft.Json.JsonConvert.SerializeObject(typChanged))
-        StartWithNewDatabase("MessagingJobTestSyncTarget")
+        StartWithNewDatabase("MessagingTestSyncTarget")
         ' The rows before the one without a GUID are written; that one is reported, and the call gives no results.
         Assert.Null(typConfig.SyncConfigClassMethod.SyncUpdate(gtypConnection, typChanged.Data.Data, typConfig, False))
         Assert.Contains("SyncUpdate: Unrecognized Guid format.", gchlHandler.GetMessageHistory())
