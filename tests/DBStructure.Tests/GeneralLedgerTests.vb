@@ -1,7 +1,7 @@
 Imports Client
 
 ''' <summary>
-''' Finance (job 26) through the client's general ledger, which the client's start hands to
+''' Finance through the client's general ledger, which the client's start hands to
 ''' DBStructure: a creditor invoice's distribution lines without its trade creditor line.
 ''' </summary>
 Public Class GeneralLedgerTests

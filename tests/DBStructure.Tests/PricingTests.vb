@@ -2,7 +2,7 @@ Imports Client
 Imports LANTAVIA.Enums
 
 ''' <summary>
-''' The pricing and preference screens of 004 (jobs 8 to 15) as the client's menu opens them, each
+''' The pricing and preference screens of 004 as the client's menu opens them, each
 ''' test on a new stand-in database (PricingTestN) with the seed user logged in.
 ''' </summary>
 Public Class PricingTests

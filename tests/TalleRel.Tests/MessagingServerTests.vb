@@ -6,7 +6,7 @@ Imports TalleRel
 Imports Xunit
 
 ''' <summary>
-''' Messaging (job 28) from the client's start to the server's tasks: e-mails from a document
+''' Messaging from the client's start to the server's tasks: e-mails from a document
 ''' template logged by the client and sent by the server's e-mail processor through an SMTP
 ''' receiver on this machine; SMS logged for a manifest's lines and sent by the server's SMS task
 ''' to the SMS provider stand-in (stubs/SmsProvider).

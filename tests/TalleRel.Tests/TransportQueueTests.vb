@@ -6,7 +6,7 @@ Imports TalleRel
 Imports Xunit
 
 ''' <summary>
-''' The server's transport queues (job 22) as ProcessTalleRelTasks starts them behind the licence
+''' The server's transport queues as ProcessTalleRelTasks starts them behind the licence
 ''' check, on the server tests' database: each queue, turned on by its client preference, takes a
 ''' row a handheld or a screen left in it and does its work. The consignments and manifests they
 ''' work on are booked through the client's start on the same settings file.

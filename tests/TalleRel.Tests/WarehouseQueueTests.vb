@@ -4,7 +4,7 @@ Imports TalleRel
 Imports Xunit
 
 ''' <summary>
-''' Warehouse (job 25) through the server's queue, started behind the refused licence check as the
+''' Warehouse through the server's queue, started behind the refused licence check as the
 ''' other server tests start it: from the client's start, a warehouse of a receipt bin and two
 ''' storage bins, a stock order received through the receipt queue and put away, and a customer
 ''' order picked from two bins and despatched through the pick and despatch queues.
