@@ -74,7 +74,7 @@ namespace LANTAVIA.Entities
 
         public long ChassisID { get; set; }
 
-        public long ExternalJobID { get; set; }  //TPA-622
+        public long ExternalJobID { get; set; }
 
         public int RequestCompletion { get; set; }
 
