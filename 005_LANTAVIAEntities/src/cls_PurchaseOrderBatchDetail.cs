@@ -96,7 +96,7 @@ namespace LANTAVIA.Entities
                 f.PurchaseOrderAnswers.Add(item.Current.Clone());
             }
 
-            return (cls_PurchaseOrderBatchDetail)f;
+            return f;
         }
     }
 }

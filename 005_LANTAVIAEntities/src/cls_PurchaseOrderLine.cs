@@ -217,7 +217,7 @@ namespace LANTAVIA.Entities
             f.PurchaseOrderLabTest = new List<cls_PurchaseOrderLabTest>();
             f.PurchaseOrderLabTest.AddRange(PurchaseOrderLabTest.ToArray());
 
-            return (cls_PurchaseOrderLine)f;
+            return f;
         }
     }
 }

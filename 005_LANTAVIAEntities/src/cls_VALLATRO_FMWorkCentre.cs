@@ -31,7 +31,7 @@ namespace LANTAVIA.Entities
         public object Clone()
         {
             cls_VALLATRO_FMWorkCentre NewClass = (cls_VALLATRO_FMWorkCentre)MemberwiseClone();
-            NewClass._WorkCentre = (cls_MFG_WorkCentre)_WorkCentre.Clone();
+            NewClass._WorkCentre = _WorkCentre.Clone();
             return NewClass;
         }
     }
