@@ -543,7 +543,7 @@ Public Class frmServerConfig_MultiSQLServer
             ' Table.Rows and the DataView are indexed by the same CurrentRowIndex. This holds only
             ' while the view is unsorted and unfiltered and the table holds no deleted rows.
             ' Sorting is turned off on both the grid and its view.
-            Dim rowLine As DataRow = CType(dtvLines.Table.Rows(grdDatabases.CurrentRowIndex), DataRow)
+            Dim rowLine As DataRow = dtvLines.Table.Rows(grdDatabases.CurrentRowIndex)
             Dim typLine As IniFile.cls_Database = PopulateDatabase(dtvLines, grdDatabases.CurrentRowIndex)
 
             frmDatabaseEntry.DatabaseEntry = typLine

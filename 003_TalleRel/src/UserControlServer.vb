@@ -59,7 +59,7 @@ Friend Class UserControlServer
                                                                                     _chlHandler.DatabaseObject,
                                                                                     _chlHandler.MultiLingualObject,
                                                                                     _prmManageParams)
-            DBStructure.Mod_GlobalVariables.Initialise(CType(Nothing, Object), _typConnection)
+            DBStructure.Mod_GlobalVariables.Initialise(Nothing, _typConnection)
             _Log.WriteSystemLog(LogType.Event, MethodBase.GetCurrentMethod.Name, "Initialise Winsock", "")
             'Bind to Network
             wskServer = New Winsock.Winsock(_sIPAddress, _lPortNo)

@@ -47,7 +47,7 @@ Public Class clsFunctionGroup
 
             ' A positive number in sSearch1 limits the result to web groups. Val gives 0 for blank
             ' or non-numeric text.
-            If Not sSearch1 = "" And CDbl(Val(sSearch1)) > 0 Then
+            If Not sSearch1 = "" And Val(sSearch1) > 0 Then
 
                 sSQL &= " AND IsWebGroup = " & 1
 

@@ -16,7 +16,7 @@ Public Class frmChangeAuthorisation
 
     Private Sub btnSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSave.Click
         Try
-            If Not ValidateStdText(Me.txtNewPassword, CStr(Me.lblNewPassword.Text), eValStdText.strTextNotEmpty, gtypConnection) Then Exit Sub
+            If Not ValidateStdText(Me.txtNewPassword, Me.lblNewPassword.Text, eValStdText.strTextNotEmpty, gtypConnection) Then Exit Sub
             If clsUser.UpdateAuthorisation(gchlHandler.UserID, Me.txtNewPassword.Text) Then
                 Me.Close()
             End If
