@@ -48,8 +48,7 @@ namespace LANTAVIA.Entities
         /// </summary>
         public object Clone()
         {
-            var myclass = this.MemberwiseClone();
-            return myclass;
+            return this.MemberwiseClone();
         }
     }
 }

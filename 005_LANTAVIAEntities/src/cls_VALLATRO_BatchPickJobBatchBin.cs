@@ -29,8 +29,7 @@ namespace LANTAVIA.Entities
         /// </summary>
         public cls_VALLATRO_BatchPickJobBatchBin Clone()
         {
-            cls_VALLATRO_BatchPickJobBatchBin NewClass = (cls_VALLATRO_BatchPickJobBatchBin)this.MemberwiseClone();
-            return NewClass;
+            return (cls_VALLATRO_BatchPickJobBatchBin)this.MemberwiseClone();
         }
     }
 }
