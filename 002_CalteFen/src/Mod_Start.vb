@@ -29,7 +29,7 @@ Friend Module Mod_Start
 				End If
 			End If
 
-			If Val(sDBType) = 1 Then
+			If Val(sDBType) = frmServerConfig_MSAccess.EnumDatabaseType.MS_Access_Database Then
 				Application.Run(New frmServerConfig_MSAccess)
 			ElseIf Val(sDBCount) > 1 Then
 				Application.Run(New frmServerConfig_MultiSQLServer)

@@ -166,11 +166,11 @@ Public Class frmServerConfig_MSAccess
             Select Case iniInfo.DatabaseType
                 Case EnumDatabaseType.MS_Access_Database
                     ' The DBTYPE numbers match the EnumDatabaseType values 1 and 2.
-                    myIniFileString = myIniFileString & "DBTYPE=" & CStr(1) & vbCrLf
+                    myIniFileString = myIniFileString & "DBTYPE=" & CStr(EnumDatabaseType.MS_Access_Database) & vbCrLf
                     myIniFileString = myIniFileString & "DATABASE=" & iniInfo.MsAccessInfo.DatabasePathName & vbCrLf
 
                 Case Else : '-----MS SQL Server-----
-                    myIniFileString = myIniFileString & "DBTYPE=" & CStr(2) & vbCrLf
+                    myIniFileString = myIniFileString & "DBTYPE=" & CStr(EnumDatabaseType.MS_Sql_Server) & vbCrLf
                     myIniFileString = myIniFileString & "DBSERVER=" & iniInfo.MsSqlServerInfo.DBServerIP & vbCrLf
                     myIniFileString = myIniFileString & "DBPORTNO=" & CStr(iniInfo.MsSqlServerInfo.DBServerPort) & vbCrLf
                     myIniFileString = myIniFileString & "DBUSERNAME=" & iniInfo.MsSqlServerInfo.DBServerUsername & vbCrLf
