@@ -437,21 +437,21 @@ Public Class frmLogViewer
             ' DefaultButton2 makes No the default, so pressing Enter does not delete.
             If MsgBox(sMsg, MsgBoxStyle.Question + MsgBoxStyle.DefaultButton2 + MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                 Dim sSQL As String = ""
-                Dim lngIDs As String = ""
+                Dim sIDs As String = ""
 
                 With lvwListing
                     For Each LvItem As ListViewItem In .SelectedItems
                         ' Converting to Long and back means only numeric text goes into the IN
                         ' list. A non-numeric ID throws here, before anything is deleted.
-                        lngIDs &= ", " & CLng(LvItem.SubItems(3).Text).ToString() ' Add to delete later
+                        sIDs &= ", " & CLng(LvItem.SubItems(3).Text).ToString() ' Add to delete later
                     Next
                     ' Removes the leading comma and space. For example, ", 12, 7" becomes "12, 7".
-                    lngIDs = Trim(Mid(lngIDs, 2))
+                    sIDs = Trim(Mid(sIDs, 2))
                 End With
 
                 ' Empty when no rows are selected, and then no DELETE is run.
-                If lngIDs <> "" Then
-                    sSQL = " DELETE FROM [SystemLog] WHERE [ID] IN (" & lngIDs & ") "
+                If sIDs <> "" Then
+                    sSQL = " DELETE FROM [SystemLog] WHERE [ID] IN (" & sIDs & ") "
                     If gdbcConnector.ExecSQL(sSQL) Then
                         Search()
                     Else

@@ -553,8 +553,8 @@ Public Class frmFunctionGroup
                         ' This is a reverse lookup that scans the whole hashtable, so each
                         ' ancestor costs one pass over all LANTAVIA nodes. It returns 0 when no entry
                         ' matches.
-                        Dim dFindParentId As Long = GetFirstKeyFromValue(_hstNodes, trvParent)
-                        lstAncestryToAdd.Add(dFindParentId)
+                        Dim lParentID As Long = GetFirstKeyFromValue(_hstNodes, trvParent)
+                        lstAncestryToAdd.Add(lParentID)
                         trvParent = CType(trvParent.ParentNode, LANTAVIA_DX_TreeListNode)
                     End While
 
