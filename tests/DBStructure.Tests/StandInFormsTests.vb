@@ -126,7 +126,7 @@ Public Class StandInFormsTests
         typPricing.Pricing.ID = lHeaderID
         typPricing.Pricing.PricingCodeID = lCodeID
         typPricing.Pricing.PricingTableID_1 = 12
-        typPricing.Pricing.PricingEffectiveDate = New cls_PricingEffectiveDate With {.PricingHeaderID = lHeaderID, .EffectiveDate = New Date(2026, 3, 1), .EndDate = New Date(2026, 4, 1), .FixedValue = 12, .Active = 1}
+        typPricing.Pricing.PricingEffectiveDate = New cls_PricingEffectiveDate With {.PricingHeaderID = lHeaderID, .EffectiveDate = New Date(2026, 3, 1), .EndDate = New Date(2026, 4, 1), .FixedValue = 12, .Active = YesNoType.Yes}
         Dim sSQL As String = DBStructure.clsPricing.GetSQL_SavePricingMultipleRanges(typPricing, gtypConnection, False)
         Assert.True(gtypConnection.dbcConnector.ExecSQL(sSQL), "" & gtypConnection.dbcConnector.GetErrorException?.Message)
 
