@@ -168,8 +168,7 @@ namespace LANTAVIA.Entities
                 }
                 else if (_CalculateUsingDeclared)
                 {
-                    // Declared metrics are refreshed only on this branch. When declared items and
-                    // pallets are both zero, a copy of the normal metrics comes back instead.
+                    // Declared metrics are refreshed only on this branch.
                     SaveDeclareMetricsToClass();
                     // Declared values count as absent when items and pallets are both zero, even if weight
                     // or cubic is set. For example, declared weight 50 with 0 items and 0 pallets is
