@@ -51,11 +51,18 @@ Public Class Processor
 
   Public Sub WriteSystemLog(ByVal eType As eLogType, ByVal sSource As String, ByVal sDescription As String, Optional ByVal sUsername As String = "")
     Try
-      ' After more than 1000 counted writes the log file is compacted and counting restarts.
+      ' After more than 1000 counted writes the log file is compacted and counting restarts. A
+      ' compaction that fails (no Access engine to run it) leaves the file as it is, and the entry
+      ' is still written.
       If _iLogCounter > 1000 Then
-        clsGlobal.CompactLogFile()
         _iLogCounter = 0
+        Try
+          clsGlobal.CompactLogFile()
+        Catch exCompact As Exception
+          Trace.WriteLine(exCompact.ToString)
+        End Try
       End If
+      _iLogCounter += 1
 
       Dim sSQL As String = GetSQL_InsertLog(eType, "SystemLog", sSource, sDescription, sUsername)
       ' ExecSQL signals failure by returning False, so the connector's stored error is raised
