@@ -27,8 +27,8 @@ Public Class frmServerConfig_MSSQLSERVER
 			With _typServerInfo
 				.ServerName = txtServerName.Text.Trim
 				.ServerIP = txtServerIP.Text.Trim
-				' Val reads leading digits only, so "80ab" gives 80 and "abc" or "" gives 0. Only
-				' values below 1 are rejected.
+				' Val reads leading digits only, so "80ab" gives 80 and "abc" or "" gives 0. Values
+				' below 1 or above 65535 are rejected.
 				.ServerPort = Val(txtServerPort.Text.Trim)
 				.UserControlServerPort = Val(txtUserControlPortNo.Text.Trim)
 
@@ -57,11 +57,11 @@ Public Class frmServerConfig_MSSQLSERVER
 					MsgBox("Server IP address cannot be empty.", MsgBoxStyle.Critical, Me.Text)
 					If txtServerIP.Enabled = True And txtServerIP.Visible = True Then txtServerIP.Focus()
 					Exit Sub
-				ElseIf .ServerPort < 1 Then
+				ElseIf .ServerPort < 1 OrElse .ServerPort > 65535 Then
 					MsgBox("Invalid Server Port Number.", MsgBoxStyle.Critical, Me.Text)
 					If txtServerPort.Enabled = True And txtServerPort.Visible = True Then txtServerPort.Focus()
 					Exit Sub
-				ElseIf .UserControlServerPort < 1 Then
+				ElseIf .UserControlServerPort < 1 OrElse .UserControlServerPort > 65535 Then
 					MsgBox("Invalid Server Port Number.", MsgBoxStyle.Critical, Me.Text)
 					If txtUserControlPortNo.Enabled = True And txtUserControlPortNo.Visible = True Then txtUserControlPortNo.Focus()
 					Exit Sub
@@ -77,7 +77,7 @@ Public Class frmServerConfig_MSSQLSERVER
 					MsgBox("Client Database IP address cannot be empty.", MsgBoxStyle.Critical, Me.Text)
 					If txtDBServerIP_Client.Enabled = True And txtDBServerIP_Client.Visible = True Then txtDBServerIP_Client.Focus()
 					Exit Sub
-				ElseIf .Databases(0).PortNo < 1 Then
+				ElseIf .Databases(0).PortNo < 1 OrElse .Databases(0).PortNo > 65535 Then
 					MsgBox("Invalid SQL Server Port Number.", MsgBoxStyle.Critical, Me.Text)
 					If txtDBServerPort.Enabled = True And txtDBServerPort.Visible = True Then txtDBServerPort.Focus()
 					Exit Sub
