@@ -273,13 +273,13 @@ Public Class frmServerConfig_MultiSQLServer
 
             ' IsNumeric accepts "0", so the Val check is what rejects a zero port. Negative
             ' numbers pass both checks.
-            If Not IsNumeric(txtServerPort.Text) Or Val(txtServerPort.Text) = 0 Then
+            If Not IsNumeric(txtServerPort.Text) Or Val(txtServerPort.Text) = 0 Or Val(txtServerPort.Text) > 65535 Then
                 MessageBox.Show("Invalid Port Number 1", "Port Number 1 Required.", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 txtServerPort.Focus()
                 ValidateForm = False : Exit Function
             End If
 
-            If Not IsNumeric(txtUserControlPortNo.Text) Or Val(txtUserControlPortNo.Text) = 0 Then
+            If Not IsNumeric(txtUserControlPortNo.Text) Or Val(txtUserControlPortNo.Text) = 0 Or Val(txtUserControlPortNo.Text) > 65535 Then
                 MessageBox.Show("Invalid Port Number 2", "Port Number 2 Required.", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 txtUserControlPortNo.Focus()
                 ValidateForm = False : Exit Function
@@ -334,7 +334,7 @@ Public Class frmServerConfig_MultiSQLServer
 
 
             ' A null port turns into "" and Val gives 0, so an empty port is rejected here.
-            If Val(rowLine("PortNo").ToString) = 0 Then
+            If Val(rowLine("PortNo").ToString) = 0 Or Val(rowLine("PortNo").ToString) > 65535 Then
                 MessageBox.Show("Invalid Client DB Port Number.", "Invalid Port Number.", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 SetGridTextFieldFocus(gdvDatabases, iCounter, "PortNo")
                 Return False
@@ -405,7 +405,7 @@ Public Class frmServerConfig_MultiSQLServer
                 If Not ValidateLine(iCounter) Then Return False
 
                 ' A row with an empty server IP is not saved, so blank rows vanish on save.
-                If dtvLines(iCounter).Item("ServerIPAddress").ToString <> "" Then
+                If dtvLines(iCounter).Item("ServerIPAddress").ToString.Trim <> "" Then
                     Dim typDatabase As IniFile.cls_Database = PopulateDatabase(dtvLines, iCounter)
 
                     _typServerInfo.Databases.Add(typDatabase)
@@ -513,7 +513,7 @@ Public Class frmServerConfig_MultiSQLServer
             End If
 
             frmDatabaseEntry.DatabaseEntry = typLine
-            If dtvLines.Count > 1 Then
+            If dtvLines.Count > 0 Then
                 frmDatabaseEntry.RequireCode = True
             End If
             ' -1 excludes no row, so every existing code is passed to the dialog.
