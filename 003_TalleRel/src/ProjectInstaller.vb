@@ -69,12 +69,15 @@ Imports IniFile
                     ' name.
                     .ServerName = .ServerName.Trim
                     Result = .ServerName
+                Else
+                    Throw New InvalidOperationException("The service name could not be read from the INI file.")
                 End If
             End With
 
         Catch ex As Exception
             _Log.WriteSystemLog(LogSystem.Mod_Global.eLogType.Critical,
                                 System.Reflection.MethodBase.GetCurrentMethod().Name, ex.ToString, "")
+            Throw
         End Try
 
         GetServiceName = Result
