@@ -7,11 +7,12 @@ Friend Class clsDependency
             ' Status throws when no service by this name is installed, so a missing SQL Server
             ' leaves bResult False. A stopped one is started here, and a failed start also gives
             ' False.
-            Dim wsSQLService As New ServiceProcess.ServiceController(SQL_SERVER_SERVICE_NAME)
-            wsSQLService.Refresh()
-            If wsSQLService.Status <> ServiceProcess.ServiceControllerStatus.Running Then
-                wsSQLService.Start()
-            End If
+            Using wsSQLService As New ServiceProcess.ServiceController(SQL_SERVER_SERVICE_NAME)
+                wsSQLService.Refresh()
+                If wsSQLService.Status <> ServiceProcess.ServiceControllerStatus.Running Then
+                    wsSQLService.Start()
+                End If
+            End Using
 
             bResult = True
         Catch ex As Exception
