@@ -105,6 +105,7 @@ Public Class clsUser
 
                         Case TrueFalseErrorType.Error_
                             gchlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, .GetErrorException, MsgBoxStyle.Critical)
+                            Return True
                     End Select
 
                     If _dicEnforceSingleLogon.ContainsKey(iDatabaseNo) = False Then
