@@ -555,6 +555,7 @@ Public Class clsServer
             For iCount As Integer = 0 To sDBCodes.Count - 1
                 ' Logic for multiple databases
                 If iCount > 0 Then
+                    MainDBCon.CloseDatabase()
                     MainDBCon = Multicompany.clsMulticompany_Common.GetDBConnection(sDBCodes(iCount))
                     chlHandler.DatabaseObject = MainDBCon
                     manParam.CentralHandler = chlHandler
@@ -564,6 +565,7 @@ Public Class clsServer
                     typDBWZScheduler.ProcessMELNEREXSchedule(0)
                 End Using
             Next
+            MainDBCon.CloseDatabase()
         Catch iexErr As Exception
             gchlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, iexErr, MsgBoxStyle.Critical)
         End Try
@@ -573,9 +575,14 @@ Public Class clsServer
         _bInDataWizardSchedule = False
 
         ' Uses the interval last loaded by LoadProcessInterval, which the server-task timer
-        ' refreshes, so a change takes effect after this run.
-        _tmrDataWizardSchedule.Change(TimeSpan.FromSeconds(_iTalleRelDataWizardSchedulingInterval_Seconds),
-                               TimeSpan.FromSeconds(_iTalleRelDataWizardSchedulingInterval_Seconds))
+        ' refreshes, so a change takes effect after this run. An interval of 0 switches the
+        ' task off and leaves this timer stopped until a restart.
+        If _iTalleRelDataWizardSchedulingInterval_Seconds > 0 Then
+            _tmrDataWizardSchedule.Change(TimeSpan.FromSeconds(_iTalleRelDataWizardSchedulingInterval_Seconds),
+                                   TimeSpan.FromSeconds(_iTalleRelDataWizardSchedulingInterval_Seconds))
+        Else
+            _tmrDataWizardSchedule.Change(-1, -1)
+        End If
     End Sub
 
 #End Region
@@ -1386,6 +1393,7 @@ Public Class clsServer
                     End If
                 End If
             End If
+            dbTaskCon.CloseDatabase()
         Catch iexError As Exception
             gchlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, iexError, MsgBoxStyle.Critical)
         End Try
