@@ -91,10 +91,11 @@ Public Class clsService
             ' Start rather than Run, so OnStart returns instead of blocking until shutdown.
             _host.Start()
         Catch ex As Exception
-            ' Failures are only logged, so the service still counts as started even if the engine
-            ' or host did not come up.
+            ' Failures are logged and rethrown, so the service does not count as started if the
+            ' engine or host did not come up.
             _Log.WriteSystemLog(LogSystem.Mod_Global.eLogType.Critical,
                                 System.Reflection.MethodBase.GetCurrentMethod().Name, ex.ToString, "")
+            Throw
         End Try
     End Sub
 
@@ -139,8 +140,9 @@ Public Class clsService
                 End If
                 ' Stops through the service manager by the INI ServerName, which the installer
                 ' also uses as the service name.
-                Dim srvcSceController As New ServiceController(.ServerName)
-                srvcSceController.Stop()
+                Using srvcSceController As New ServiceController(.ServerName)
+                    srvcSceController.Stop()
+                End Using
             End With
 
         Catch ex As Exception
