@@ -3,7 +3,8 @@ Imports LANTAVIA.Interfaces
 
 ''' <summary>
 ''' Engines are held in shared fields, so one instance of each is built through clsDynamicPricing
-''' and reused for the whole process.
+''' and reused for the whole process. The getters that would have to switch a reused engine to the
+''' caller's connection build each later caller an engine of its own instead.
 ''' </summary>
 Public Class clsCostingInstance
 
@@ -60,9 +61,9 @@ Public Class clsCostingInstance
                 _typWMS_ServiceRate = clsDynamicPricing.GetDynamicPricing_WMS_ServiceRate_Pricing(typConnection)
                 If Not _typWMS_ServiceRate Is Nothing Then _bInitialised_WMSServiceRate = True
             Else
-                ' A reused engine is switched to the caller's connection. Every caller shares the
-                ' same instance, so the most recent caller's connection is the one it holds.
-                _typWMS_ServiceRate.Connection = typConnection
+                ' Later callers each get their own engine built on their own connection, so the
+                ' shared instance keeps the connection it was created with.
+                Return clsDynamicPricing.GetDynamicPricing_WMS_ServiceRate_Pricing(typConnection)
             End If
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
@@ -130,9 +131,7 @@ Public Class clsCostingInstance
                     _bInitialised_StockOrder = True
                 End If
             Else
-                ' As above, the shared stock order engine takes on the connection of whoever
-                ' called last.
-                _typStockOrder.Connection = typConnection
+                Return clsDynamicPricing.GetDynamicPricing_StockOrder(typConnection)
             End If
 
         Catch ex As Exception
@@ -153,7 +152,7 @@ Public Class clsCostingInstance
                     _bInitialised_CustomerOrder = True
                 End If
             Else
-                _typCustomerOrderCosting.Connection = typConnection
+                Return clsDynamicPricing.GetDynamicPricing_CustomerOrderCosting(typConnection)
             End If
 
         Catch ex As Exception
@@ -174,7 +173,7 @@ Public Class clsCostingInstance
                     _bInitialised_TransportCosting = True
                 End If
             Else
-                _typTransportCosting.Connection = typConnection
+                Return clsDynamicPricing.GetDynamicCosting_Manifest(typConnection)
             End If
 
         Catch ex As Exception
@@ -196,7 +195,7 @@ Public Class clsCostingInstance
                     _bInitialised_InventoryCosting = True
                 End If
             Else
-                _typInventoryCosting.Connection = typConnection
+                Return clsDynamicPricing.GetDynamicCosting_Inventory(typConnection)
             End If
 
         Catch ex As Exception
