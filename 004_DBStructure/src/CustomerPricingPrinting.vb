@@ -127,10 +127,14 @@ Public Class CustomerPricingPrinting
 
             ' The form's Print flag is False when the dialog is closed without confirming. In
             ' that case nothing is printed.
-            If Not frm.Print Then Exit Try
+            If Not frm.Print Then
+                frm.Dispose()
+                Exit Try
+            End If
 
             PrintPriceList(frm.CustomerID, frm.EffectiveDate, frm.FromDate, frm.ToDate, frm.chkInclProductCodeColumn.Checked, _
                    frm.chkInclUOMColumn.Checked, frm.chkInclPriceColumn.Checked, frm.txtReportGroup.ID)
+            frm.Dispose()
             frm = Nothing
 
         Catch ex As Exception
