@@ -111,6 +111,8 @@ Public Class DateTimeTextBox : Inherits AdvancedTextBox.StdTextBox
             End If
 
             sText = sText.Trim
+            ' Committed text carries the current culture's date separator, read here as a slash.
+            sText = sText.Replace(Globalization.CultureInfo.CurrentCulture.DateTimeFormat.DateSeparator, "/")
 
             If sText.Contains("/") Then
                 ' Only text with two or more slashes is read as day/month/year. Any other text
@@ -126,11 +128,11 @@ Public Class DateTimeTextBox : Inherits AdvancedTextBox.StdTextBox
             End If
 
 
-            ' Digit-only dates: a leading 0 always reads ddMMyy, 8 or more characters read
-            ' ddMMyyyy, and 5 to 7 read ddMMyy. Four characters read ddMM in the current year, and
-            ' 2 or 3 read only the day in the current month and year. Shorter text leaves the day
-            ' at 0, which returns today.
-            If sText.StartsWith("0") Then
+            ' Digit-only dates: a leading 0 reads ddMMyy unless there are 4 or 8 or more
+            ' characters, 8 or more characters read ddMMyyyy, and 5 to 7 read ddMMyy. Four
+            ' characters read ddMM in the current year, and 2 or 3 read only the day in the current
+            ' month and year. Shorter text leaves the day at 0, which returns today.
+            If sText.StartsWith("0") AndAlso sText.Length <> 4 AndAlso sText.Length < 8 Then
                 sDate = Strings.Left(sText, 2)
                 sMonth = Mid(sText, 3, 2)
                 sYear = Mid(sText, 5, 2)
@@ -187,7 +189,7 @@ skipover:
     ''' Returns "HH:mm". Blank text gives the current time.
     ''' </summary>
     Private Function GetTime(ByVal sText As String) As String
-        GetTime = Now.ToString("HH:mm")
+        GetTime = Now.ToString("HH':'mm")
         Try
 
             Dim sTime As String = ""
@@ -317,7 +319,7 @@ skipover:
 
             Dim dtTempTime As New DateTime
 
-            If DateTime.TryParseExact(Me.Text, "HH:mm dd/MM/yyyy dddd", System.Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.AssumeLocal, dtTempTime) Then
+            If DateTime.TryParseExact(Me.Text, "HH':'mm dd/MM/yyyy dddd", System.Globalization.CultureInfo.CurrentCulture, Globalization.DateTimeStyles.AssumeLocal, dtTempTime) Then
                 Return dtTempTime
             Else : Return New DateTime
             End If
