@@ -2,6 +2,7 @@ Imports LANTAVIA.Interfaces
 Imports LANTAVIA.Enums
 Imports CentralHandlerLibrary
 Imports LANTAVIA.Entities
+Imports System.Globalization
 
 Public Class InvoiceSubline
 
@@ -168,14 +169,14 @@ Public Class InvoiceSubline
                 sSql &= ", " & typConnection.dbcConnector.Str2SQL(.TextField3)
                 sSql &= ", " & typConnection.dbcConnector.Str2SQL(.TextField4)
                 sSql &= ", " & typConnection.dbcConnector.Str2SQL(.TextField5)
-                sSql &= ", " & .NumField1
-                sSql &= ", " & .NumField2
-                sSql &= ", " & .NumField3
-                sSql &= ", " & .NumField4
-                sSql &= ", " & .NumField5
-                sSql &= ", " & .NumField6
-                sSql &= ", " & .NumField7
-                sSql &= ", " & .DocumentLineID
+                sSql &= ", " & Convert.ToString(.NumField1, CultureInfo.InvariantCulture)
+                sSql &= ", " & Convert.ToString(.NumField2, CultureInfo.InvariantCulture)
+                sSql &= ", " & Convert.ToString(.NumField3, CultureInfo.InvariantCulture)
+                sSql &= ", " & Convert.ToString(.NumField4, CultureInfo.InvariantCulture)
+                sSql &= ", " & Convert.ToString(.NumField5, CultureInfo.InvariantCulture)
+                sSql &= ", " & Convert.ToString(.NumField6, CultureInfo.InvariantCulture)
+                sSql &= ", " & Convert.ToString(.NumField7, CultureInfo.InvariantCulture)
+                sSql &= ", " & Convert.ToString(.DocumentLineID, CultureInfo.InvariantCulture)
                 sSql &= " ) "
 
 
@@ -211,13 +212,13 @@ Public Class InvoiceSubline
             sSql &= " [TextField3] = " & typConnection.dbcConnector.Str2SQL(.TextField3) & ", "
             sSql &= " [TextField4] = " & typConnection.dbcConnector.Str2SQL(.TextField4) & ", "
             sSql &= " [TextField5] = " & typConnection.dbcConnector.Str2SQL(.TextField5) & ", "
-            sSql &= " [NumField1] = " & .NumField1 & ", "
-            sSql &= " [NumField2] = " & .NumField2 & ", "
-            sSql &= " [NumField3] = " & .NumField3 & ", "
-            sSql &= " [NumField4] = " & .NumField4 & ", "
-            sSql &= " [NumField5] = " & .NumField5 & ", "
-            sSql &= " [NumField6] = " & .NumField6 & ", "
-            sSql &= " [NumField7] = " & .NumField7 & ", "
+            sSql &= " [NumField1] = " & Convert.ToString(.NumField1, CultureInfo.InvariantCulture) & ", "
+            sSql &= " [NumField2] = " & Convert.ToString(.NumField2, CultureInfo.InvariantCulture) & ", "
+            sSql &= " [NumField3] = " & Convert.ToString(.NumField3, CultureInfo.InvariantCulture) & ", "
+            sSql &= " [NumField4] = " & Convert.ToString(.NumField4, CultureInfo.InvariantCulture) & ", "
+            sSql &= " [NumField5] = " & Convert.ToString(.NumField5, CultureInfo.InvariantCulture) & ", "
+            sSql &= " [NumField6] = " & Convert.ToString(.NumField6, CultureInfo.InvariantCulture) & ", "
+            sSql &= " [NumField7] = " & Convert.ToString(.NumField7, CultureInfo.InvariantCulture) & ", "
             sSql &= " [DocumentLineID] = " & .DocumentLineID & " "
 
             ' The row is matched on ID alone. An entity whose ID was never loaded matches no row,
@@ -253,13 +254,13 @@ Public Class InvoiceSubline
                 sSql &= " SET "
                 sSql &= " [InvoiceLineID] = " & .InvoiceLineID & ", "
                 sSql &= " [LineID] = " & .LineID & ", "
-                sSql &= " [NumField1] = " & .NumField1 & ", "
-                sSql &= " [NumField2] = " & .NumField2 & ", "
-                sSql &= " [NumField3] = " & .NumField3 & ", "
-                sSql &= " [NumField4] = " & .NumField4 & ", "
-                sSql &= " [NumField5] = " & .NumField5 & ", "
-                sSql &= " [NumField6] = " & .NumField6 & ", "
-                sSql &= " [NumField7] = " & .NumField7 & " "
+                sSql &= " [NumField1] = " & Convert.ToString(.NumField1, CultureInfo.InvariantCulture) & ", "
+                sSql &= " [NumField2] = " & Convert.ToString(.NumField2, CultureInfo.InvariantCulture) & ", "
+                sSql &= " [NumField3] = " & Convert.ToString(.NumField3, CultureInfo.InvariantCulture) & ", "
+                sSql &= " [NumField4] = " & Convert.ToString(.NumField4, CultureInfo.InvariantCulture) & ", "
+                sSql &= " [NumField5] = " & Convert.ToString(.NumField5, CultureInfo.InvariantCulture) & ", "
+                sSql &= " [NumField6] = " & Convert.ToString(.NumField6, CultureInfo.InvariantCulture) & ", "
+                sSql &= " [NumField7] = " & Convert.ToString(.NumField7, CultureInfo.InvariantCulture) & " "
 
                 sSql &= " WHERE "
                 sSql &= " [ID] "
