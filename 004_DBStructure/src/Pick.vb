@@ -36,7 +36,7 @@ Public Class clsPickJobStatusVar
         Dim sResult = ""
         Try
             If _dtvView Is Nothing Then LoadData(typConnection)
-            If _dtvView Is Nothing Then Return 0
+            If _dtvView Is Nothing Then Return ""
             ' Each call sets its own RowFilter before reading Item(0), because the shared view
             ' keeps whatever filter the previous call left on it.
             _dtvView.RowFilter = "NumField1 = " & eStatus
@@ -238,7 +238,7 @@ Public Class clsMFGProductionLineCalendar
                 sSQL = sSQL & ", " & typConnection.dbcConnector.Str2SQL(.PeriodName)
                 sSQL = sSQL & ", " & typConnection.dbcConnector.Str2SQL(.PeriodShortName)
                 sSQL = sSQL & ", " & .PeriodStatusID
-                sSQL = sSQL & ", " & .DefaultDailyQty
+                sSQL = sSQL & ", " & .DefaultDailyQty.ToString(CultureInfo.InvariantCulture)
                 sSQL = sSQL & ", " & .DefaultDailyStages
                 sSQL = sSQL & " ) "
 
@@ -271,7 +271,7 @@ Public Class clsMFGProductionLineCalendar
                 sSQL = sSQL & ", [PeriodName] = " & typConnection.dbcConnector.Str2SQL(.PeriodName)
                 sSQL = sSQL & ", [PeriodShortName] = " & typConnection.dbcConnector.Str2SQL(.PeriodShortName)
                 sSQL = sSQL & ", [PeriodStatusID] = " & .PeriodStatusID
-                sSQL = sSQL & ", [DefaultDailyQty] = " & .DefaultDailyQty
+                sSQL = sSQL & ", [DefaultDailyQty] = " & .DefaultDailyQty.ToString(CultureInfo.InvariantCulture)
                 sSQL = sSQL & ", [DefaultDailyStages] = " & .DefaultDailyStages
 
                 sSQL = sSQL & " WHERE "
@@ -457,10 +457,11 @@ Public Class clsMFGProductionLineCalendar
                 sSQL = sSQL & " SET "
                 sSQL = sSQL & " [PeriodStartDate] = " & typConnection.dbcConnector.Date2SQL(.PeriodEndDate.AddSeconds(1)) & " "
                 sSQL = sSQL & " WHERE "
-                ' Rows are matched on start date alone, across every production line year in the
-                ' table, and _PeriodEndDate_PreviousValue must still hold the end date before the
+                ' Rows are matched on start date within the same production line, across all of
+                ' its years, and _PeriodEndDate_PreviousValue must still hold the end date before the
                 ' edit.
                 sSQL = sSQL & " [PeriodStartDate] = " & typConnection.dbcConnector.Date2SQL(._PeriodEndDate_PreviousValue.AddSeconds(1)) & " "
+                sSQL = sSQL & " AND [ProductionLineYearID] IN (SELECT [ID] FROM [MFG_ProductionLineYear] WHERE [ProductionLineID] = (SELECT [ProductionLineID] FROM [MFG_ProductionLineYear] WHERE [ID] = " & .ProductionLineYearID & ")) "
             End With
         Catch ex As Exception
             sSQL = "EXEC LogCriticalError '" & Reflection.MethodInfo.GetCurrentMethod.Name & "'"
