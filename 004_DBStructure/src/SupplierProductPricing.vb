@@ -49,12 +49,14 @@ Public Class SupplierProductPricing
             'populate any variables in the pricing search structure that need to be searched but can't be searched
             'exactly.
             Dim sa() As DBStructure.clsPricingEffectiveDate.EnumSearchSettings
-            For i As Integer = 0 To _lstPricingFields.Count - 1
-                If _lstPricingFields(i) > 0 Then
-                    ReDim Preserve sa(i)
-                    sa(i) = DBStructure.clsPricingEffectiveDate.EnumSearchSettings.SearchAlsoForZero
-                End If
-            Next
+            If _lstPricingFields IsNot Nothing Then
+                For i As Integer = 0 To _lstPricingFields.Count - 1
+                    If _lstPricingFields(i) > 0 Then
+                        ReDim Preserve sa(i)
+                        sa(i) = DBStructure.clsPricingEffectiveDate.EnumSearchSettings.SearchAlsoForZero
+                    End If
+                Next
+            End If
 
             'assign the search date
             With typSearch
