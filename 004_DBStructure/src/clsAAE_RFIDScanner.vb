@@ -1139,7 +1139,7 @@ Public Class clsAAE_RFIDScanner
             If iLength = 0 Then
                 SetMessage &= ZERO
             Else
-                sHexLength = Right("0" & iLength.ToString, 2)
+                sHexLength = Right("0" & Hex(iLength \ 2), 2)
                 SetMessage &= sHexLength
                 SetMessage &= PART3
                 SetMessage &= sMessage
@@ -1322,10 +1322,10 @@ Public Class clsAAE_RFIDScanner
                 Else
 
                     'check for minimum bytes available
-                    If .MessageLength < .DataLength + 22 Then
-                        ' Requires DataLength + 22 characters, one byte more than header (18),
-                        ' data and closing 04 (2) add up to. Example: 4 data bytes (8
-                        ' characters) need at least 30 characters here.
+                    If .MessageLength < .DataLength + 20 Then
+                        ' Requires DataLength + 20 characters, the header (18), data and
+                        ' closing 04 (2) added up. Example: 4 data bytes (8 characters) need
+                        ' at least 28 characters here.
                         .ProcessedMessage = "Invalid Message Length"
                         Return typMessage
                     End If
@@ -1551,7 +1551,7 @@ Public Class clsAAE_RFIDScanner
                         End If
 
                     Case SETSENSITIVITY 'Set Sensitivity - valid response
-                        If .DataLength <> 2 Then
+                        If .DataLength <> 6 Then
                             .ProcessedMessage = "Invalid Set Sensitivity"
                         Else
                             .Status &= .IncomingData.Substring(0, 2)
