@@ -183,11 +183,11 @@ Public Class clsAMS_Product
                 sSQL &= ", " & typConnection.dbcConnector.Str2SQL(.Description)
                 sSQL &= ", " & .CategoryID
                 sSQL &= ", " & .BookDeprMethodID
-                sSQL &= ", " & .BookDeprRate
-                sSQL &= ", " & .BookDeprYears
+                sSQL &= ", " & Convert.ToString(.BookDeprRate, Globalization.CultureInfo.InvariantCulture)
+                sSQL &= ", " & Convert.ToString(.BookDeprYears, Globalization.CultureInfo.InvariantCulture)
                 sSQL &= ", " & .TaxDeprMethodID
-                sSQL &= ", " & .TaxDeprRate
-                sSQL &= ", " & .TaxDeprYears
+                sSQL &= ", " & Convert.ToString(.TaxDeprRate, Globalization.CultureInfo.InvariantCulture)
+                sSQL &= ", " & Convert.ToString(.TaxDeprYears, Globalization.CultureInfo.InvariantCulture)
                 ' CInt turns True into -1 and False into 0. A SQL Server bit column stores any
                 ' non-zero value as 1.
                 sSQL &= ", " & CInt(.TaxSameAsBook)
@@ -233,11 +233,11 @@ Public Class clsAMS_Product
                 sSQL &= ", [Description] = " & typConnection.dbcConnector.Str2SQL(.Description)
                 sSQL &= ", [CategoryID] = " & .CategoryID
                 sSQL &= ", [BookDeprMethodID] = " & .BookDeprMethodID
-                sSQL &= ", [BookDeprRate] = " & .BookDeprRate
-                sSQL &= ", [BookDeprYears] = " & .BookDeprYears
+                sSQL &= ", [BookDeprRate] = " & Convert.ToString(.BookDeprRate, Globalization.CultureInfo.InvariantCulture)
+                sSQL &= ", [BookDeprYears] = " & Convert.ToString(.BookDeprYears, Globalization.CultureInfo.InvariantCulture)
                 sSQL &= ", [TaxDeprMethodID] = " & .TaxDeprMethodID
-                sSQL &= ", [TaxDeprRate] = " & .TaxDeprRate
-                sSQL &= ", [TaxDeprYears] = " & .TaxDeprYears
+                sSQL &= ", [TaxDeprRate] = " & Convert.ToString(.TaxDeprRate, Globalization.CultureInfo.InvariantCulture)
+                sSQL &= ", [TaxDeprYears] = " & Convert.ToString(.TaxDeprYears, Globalization.CultureInfo.InvariantCulture)
                 sSQL &= ", [TaxSameAsBook] = " & CInt(.TaxSameAsBook)
                 sSQL &= ", [GLAccountID] = " & .GLAccountID
                 sSQL &= ", [SupplierID] = " & .SupplierID
@@ -281,11 +281,11 @@ Public Class clsAMS_Product
                 ' this path.
                 sSQL &= "  [CategoryID] = " & .CategoryID
                 sSQL &= ", [BookDeprMethodID] = " & .BookDeprMethodID
-                sSQL &= ", [BookDeprRate] = " & .BookDeprRate
-                sSQL &= ", [BookDeprYears] = " & .BookDeprYears
+                sSQL &= ", [BookDeprRate] = " & Convert.ToString(.BookDeprRate, Globalization.CultureInfo.InvariantCulture)
+                sSQL &= ", [BookDeprYears] = " & Convert.ToString(.BookDeprYears, Globalization.CultureInfo.InvariantCulture)
                 sSQL &= ", [TaxDeprMethodID] = " & .TaxDeprMethodID
-                sSQL &= ", [TaxDeprRate] = " & .TaxDeprRate
-                sSQL &= ", [TaxDeprYears] = " & .TaxDeprYears
+                sSQL &= ", [TaxDeprRate] = " & Convert.ToString(.TaxDeprRate, Globalization.CultureInfo.InvariantCulture)
+                sSQL &= ", [TaxDeprYears] = " & Convert.ToString(.TaxDeprYears, Globalization.CultureInfo.InvariantCulture)
                 sSQL &= ", [TaxSameAsBook] = " & CInt(.TaxSameAsBook)
                 sSQL &= ", [GLAccountID] = " & .GLAccountID
                 sSQL &= ", [SupplierID] = " & .SupplierID
@@ -535,7 +535,7 @@ Public Class clsAMS_Product
                 Case TrueFalseErrorType.False
                     ' An unknown product ID gives no rows and leaves the empty string; only an
                     ' existing product reaches this line.
-                    sReturn = dtsDataset.Tables(0).Rows(0).Item("Prefix")
+                    sReturn = dtsDataset.Tables(0).Rows(0).Item("Prefix").ToString
             End Select
         Catch ex As Exception
             typConnection.chlHandler().Err_Handler(Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
