@@ -124,8 +124,8 @@ Public Class clsAddSubtotalsToDataView
     End Property
 
     ''' <summary>
-    ''' Call this once per table. The loop walks every table row, so a second call would sum the
-    ''' subtotal rows added by the first.
+    ''' Call this once per table. The loop walks every row of the view, so a second call would
+    ''' sum the subtotal rows added by the first.
     ''' </summary>
     Public Function AddSubTotalsToDataView(ByVal dtvView As DataView)
         Try
@@ -148,7 +148,7 @@ Public Class clsAddSubtotalsToDataView
             Dim sSubGroupedBy As Object = Nothing
             If SubColumnToGroupBy <> "" Then sSubGroupedBy = dtvView(0).Item(SubColumnToGroupBy)
             Dim iSpecialSortVal As Integer = GetSpecialSortValue(0, dtvView)
-            For icount As Integer = 0 To dtvView.Table.Rows.Count - 1
+            For icount As Integer = 0 To dtvView.Count - 1
 
                 ''--------------- Store the sub total from the before hand ---------------
                 'If the group by item is different got value in subtotals
@@ -209,7 +209,7 @@ Public Class clsAddSubtotalsToDataView
             'when   iRow <=  dtvView.Table.Rows.Count - 1 then messes up totals - Adds a bit at end.
             Dim iSpecialSortVal As Integer = GetSpecialSortValue(iRow, dtvView)
             ' This is true only for the last row, so each group is stored exactly once.
-            If iRow = dtvView.Table.Rows.Count - 1 Then
+            If iRow = dtvView.Count - 1 Then
                 StoreSubTotalRowInOverallResults(rowSubTotalValueForRow, dtvView(iRow).Item(ColumnToGroupBy), _lstAllSubTotalRowHashTable, iSpecialSortVal)
 
                 'If the subtotal for this item has Changed FROM GETTING A TOTAL WITH NO Sort Value ALSO TOTAL with a subtotal from a previous item - i.e. this row needs to be added to the _lstSubDivisionRows
@@ -273,7 +273,7 @@ Public Class clsAddSubtotalsToDataView
             For Each sColumn As String In ColumnsToAdd
                 ' Val turns the running value into a Double before the detail value is added. For
                 ' example, 10 plus 5.5 gives 15.5.
-                rowSubTotalValueForRow(sColumn) = Val(rowSubTotalValueForRow(sColumn)) + dtvView(iRow)(sColumn)
+                If Not IsDBNull(dtvView(iRow)(sColumn)) Then rowSubTotalValueForRow(sColumn) = Val(rowSubTotalValueForRow(sColumn)) + dtvView(iRow)(sColumn)
             Next
         Catch ex As Exception
             _typConnection.chlHandler().Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
