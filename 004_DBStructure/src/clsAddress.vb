@@ -33,8 +33,8 @@ Public Class clsAddress
                 sSQL = sSQL & " [State] =" & typConnection.dbcConnector.Str2SQL(.State) & ", "
                 sSQL = sSQL & " [CountryID] = " & .CountryID & ", "
                 sSQL = sSQL & " [AddressHash] = " & typConnection.dbcConnector.Str2SQL(.AddressHash) & ","
-                sSQL = sSQL & " [Latitude] = " & .Latitude & ", "
-                sSQL = sSQL & " [Longitude] = " & .Longitude
+                sSQL = sSQL & " [Latitude] = " & .Latitude.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
+                sSQL = sSQL & " [Longitude] = " & .Longitude.ToString(System.Globalization.CultureInfo.InvariantCulture)
 
                 sSQL = sSQL & " WHERE "
                 sSQL = sSQL & " [ID] "
@@ -84,8 +84,8 @@ Public Class clsAddress
                 sSQL = sSQL & ", " & typConnection.dbcConnector.Str2SQL(.State)
                 sSQL = sSQL & ", " & .CountryID
                 sSQL = sSQL & ", " & typConnection.dbcConnector.Str2SQL(.AddressHash)
-                sSQL = sSQL & ", " & .Latitude
-                sSQL = sSQL & ", " & .Longitude
+                sSQL = sSQL & ", " & .Latitude.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL = sSQL & ", " & .Longitude.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL = sSQL & " ) "
             End With
 
@@ -487,8 +487,10 @@ Public Class clsAddress
                 sAddress = $"{sAddress},{typAddress._CountryCode}"
             End If
 
-            ' Runs of whitespace become '+', so "1  Main St,Town" is sent as "1+Main+St,Town".
+            ' Runs of whitespace become '+' and each word is escaped, so "1  Main St,Town" is sent
+            ' as "1+Main+St%2CTown".
             sAddress = Regex.Replace(sAddress, "\s+", "+")
+            sAddress = String.Join("+", Array.ConvertAll(sAddress.Split("+"c), AddressOf Uri.EscapeDataString))
             Dim sRequestUri As String = $"http://maps.googleapis.com/maps/api/geocode/xml?address={sAddress}&sensor=false"
 
             Using client As New HttpClient()
@@ -501,8 +503,8 @@ Public Class clsAddress
                     Dim lngMatch As Match = Regex.Match(sContent, "<lng>([^<]*)</lng>")
 
                     If latMatch.Success AndAlso lngMatch.Success Then
-                        lat = Decimal.Parse(latMatch.Groups(1).Value)
-                        lng = Decimal.Parse(lngMatch.Groups(1).Value)
+                        lat = Decimal.Parse(latMatch.Groups(1).Value, System.Globalization.CultureInfo.InvariantCulture)
+                        lng = Decimal.Parse(lngMatch.Groups(1).Value, System.Globalization.CultureInfo.InvariantCulture)
                         ' A longitude of exactly 0 is treated as no result and returns False.
                         If lng <> 0 Then
 
@@ -519,7 +521,7 @@ Public Class clsAddress
 
                                 ' Only the coordinates are written. The hash does not include
                                 ' them, so it stays valid.
-                                sUpdate = $"UPDATE Address SET Latitude = {lat}, Longitude = {lng} WHERE ID = {typAddress.ID}"
+                                sUpdate = $"UPDATE Address SET Latitude = {lat.ToString(System.Globalization.CultureInfo.InvariantCulture)}, Longitude = {lng.ToString(System.Globalization.CultureInfo.InvariantCulture)} WHERE ID = {typAddress.ID}"
 
                                 If Not typConnection.dbcConnector.ExecSQL(sUpdate) Then
                                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod().Name(), typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
