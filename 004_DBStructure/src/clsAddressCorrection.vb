@@ -631,7 +631,7 @@ Public Class clsAddressCorrection
 			' more specific rule wins. For example, a rule with Name '' and SuburbFix 'A' followed
 			' by one with Name 'Smith' and SuburbFix 'B' gives 'B'.
 			sOrderClause = " WHERE " & sWhereClause
-			sOrderClause += " ORDER BY Name, Address, Suburb"
+			sOrderClause += " ORDER BY Name, Address, Suburb, PostCode, StateCode, CountryCode"
 
 			sSQL = GetSQL_AddressCorrection(typConnection, sOrderClause)
 
