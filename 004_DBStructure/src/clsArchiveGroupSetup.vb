@@ -99,12 +99,12 @@ Public Class clsArchiveGroupSetup
 
     ''' <summary>
     ''' All group rows and all module flags are written in one transaction, so either everything
-    ''' commits or everything rolls back. With an empty group list, bDBResult keeps its default
-    ''' False, so nothing is committed and the method returns False even when modules were given.
+    ''' commits or everything rolls back. With an empty group list, the module flags are still
+    ''' written and committed.
     ''' </summary>
     Public Shared Function SaveArchiveGroupSetups(ByVal lstArchiveGroupSEtups As List(Of cls_ArchiveGroupSetup), ByVal lstModules As List(Of cls_Param), ByVal typConnection As IConnectionVars) As Boolean
         Dim bReturnVal As Boolean
-        Dim bDBResult As Boolean
+        Dim bDBResult As Boolean = True
         Try
             typConnection.dbcConnector.BeginTransaction()
 
