@@ -228,7 +228,9 @@ Public Class clsArchiveTableGroup
                                      ByVal typConnection As IConnectionVars) As Boolean
         ' The group is reloaded by ID to choose insert or update. An ID that matches no row comes
         ' back as a new empty group whose ID is taken as 0, so the group is inserted.
-        If clsArchiveTableGroup.GetArchiveTableGroup(typArchiveTableGroup.ID, typConnection).ID = 0 Then
+        Dim typExisting As cls_ArchiveTableGroup = clsArchiveTableGroup.GetArchiveTableGroup(typArchiveTableGroup.ID, typConnection)
+        If typExisting Is Nothing Then Return False
+        If typExisting.ID = 0 Then
             Return clsArchiveTableGroup.InsertArchiveTableGroup(typArchiveTableGroup, typConnection)
         Else
             Return clsArchiveTableGroup.UpdateArchiveTableGroup(typArchiveTableGroup, typConnection)
