@@ -171,9 +171,9 @@ Public Class clsAssetDepreciation
                 GetSQL_Insert_AMS_Depreciation += ", " & typConnection.dbcConnector.Date2SQL(.DeprDate)
                 GetSQL_Insert_AMS_Depreciation += ", " & .GLYearID
                 GetSQL_Insert_AMS_Depreciation += ", " & .GLPeriodID
-                GetSQL_Insert_AMS_Depreciation += ", " & .BookDepr
+                GetSQL_Insert_AMS_Depreciation += ", " & .BookDepr.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 GetSQL_Insert_AMS_Depreciation += ", " & .BookOverride
-                GetSQL_Insert_AMS_Depreciation += ", " & .TaxDepr
+                GetSQL_Insert_AMS_Depreciation += ", " & .TaxDepr.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 GetSQL_Insert_AMS_Depreciation += ", " & .TaxOverride
                 GetSQL_Insert_AMS_Depreciation += ", " & .IsDistributed
                 GetSQL_Insert_AMS_Depreciation += ", " & .UserID
@@ -223,9 +223,9 @@ Public Class clsAssetDepreciation
                 GetSQL_Insert_AMS_Depreciation += ", " & typConnection.dbcConnector.Date2SQL(._LastDeprDate)
                 GetSQL_Insert_AMS_Depreciation += ", 0 "
                 GetSQL_Insert_AMS_Depreciation += ", 0 "
-                GetSQL_Insert_AMS_Depreciation += ", " & .BookDeprInitial
+                GetSQL_Insert_AMS_Depreciation += ", " & .BookDeprInitial.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 GetSQL_Insert_AMS_Depreciation += ", " & CInt(YesNoType.No)
-                GetSQL_Insert_AMS_Depreciation += ", " & .TaxDeprInitial
+                GetSQL_Insert_AMS_Depreciation += ", " & .TaxDeprInitial.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 GetSQL_Insert_AMS_Depreciation += ", " & CInt(YesNoType.No)
                 ' The initial entry is stored as distributed, with both override flags set to
                 ' No.
@@ -255,9 +255,9 @@ Public Class clsAssetDepreciation
                 GetSQL_Update_AMS_Depreciation += ", [DeprDate] = " & typConnection.dbcConnector.Date2SQL(.DeprDate)
                 GetSQL_Update_AMS_Depreciation += ", [GLYearID] = " & .GLYearID
                 GetSQL_Update_AMS_Depreciation += ", [GLPeriodID] = " & .GLPeriodID
-                GetSQL_Update_AMS_Depreciation += ", [BookDepr] = " & .BookDepr
+                GetSQL_Update_AMS_Depreciation += ", [BookDepr] = " & .BookDepr.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 GetSQL_Update_AMS_Depreciation += ", [BookOverride] = " & .BookOverride
-                GetSQL_Update_AMS_Depreciation += ", [TaxDepr] = " & .TaxDepr
+                GetSQL_Update_AMS_Depreciation += ", [TaxDepr] = " & .TaxDepr.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 GetSQL_Update_AMS_Depreciation += ", [TaxOverride] = " & .TaxOverride
                 GetSQL_Update_AMS_Depreciation += ", [IsDistributed] = " & .IsDistributed
                 GetSQL_Update_AMS_Depreciation += ", [UserID] = " & .UserID
