@@ -301,6 +301,7 @@ Public Class clsAutoManifestWithMultipleRuns
                 If Not chunk.TemplateOrManifestFound Then Continue For
 
                 If chunk.ManifestID > 0 Then
+                    bAddedToExistingManifest = True
                     iDropIDSeq = clsManifestLine.GetManifestLargestOrderPosition(chunk.ManifestID, typConnection)
                     iDropIDSeq += 1
                 Else
@@ -321,7 +322,7 @@ Public Class clsAutoManifestWithMultipleRuns
                 End If
 
                 typManifest = clsTMS_Manifest.GetTMS_Manifest(chunk.ManifestID, typConnection, True)
-                iDropIDSeq = 0
+                If Not bAddedToExistingManifest Then iDropIDSeq = 0
                 ' Set before UpdateDocumentDeliveryDates, which runs after the consignments
                 ' are added.
                 typManifest._UpdateDocumentDeliveryDates = bUpdateCNDelDate
@@ -511,6 +512,7 @@ Public Class clsAutoManifestWithMultipleRuns
                 End Select
             End With
         Catch ex As Exception
+            typConsign.SkipConsignment = True
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try
 
