@@ -1553,9 +1553,11 @@ Public Class clsBOM
 		Dim dtsData As DataSet
 		Dim lBOMID As Int64
 		Dim iMy As Integer = 0
-		' Reset on every call, nested ones included. Progress is raised only for iLevel 0.
-		_iTotalBoms = 0
-		_iProcessedBoms = 0
+		' Reset only on the top-level call. Progress is raised only for iLevel 0.
+		If iLevel = 0 Then
+			_iTotalBoms = 0
+			_iProcessedBoms = 0
+		End If
 		If iLevel > 50 Then
 			Return False
 		End If
@@ -1681,7 +1683,7 @@ Public Class clsBOM
 						rowResults(iInnerLoop) = dtsData.Tables(0).Rows(iOuterLoop)(iInnerLoop)
 					Next
 					dstAllProduct.Tables(0).Rows.Add(rowResults)
-					FindWhereUsed(typConnection, dstAllProduct, lProductID, dtsData.Tables(0).Rows(iOuterLoop)("ID"), iComponentVersion, iLevel + 1, bShowActive, bShowInactive, sSearchTitle, sSearchText, bIntended)
+					FindWhereUsed(typConnection, dstAllProduct, 0, dtsData.Tables(0).Rows(iOuterLoop)("ID"), iComponentVersion, iLevel + 1, bShowActive, bShowInactive, sSearchTitle, sSearchText, bIntended)
 				Next
 			Else
 				dstAllProduct.Merge(dtsData)
@@ -1904,7 +1906,7 @@ Public Class clsBOM
 				End If
 			Next
 			' 3. Check for different products at the same position.
-			If typBOM_NEW.Processes.Length <> typOldProcesses.Length Then Return True
+			If typBOM_NEW.Processes.Count(Function(p) bCompareComponentBoms OrElse p.Level <= 1) <> typOldProcesses.Length Then Return True
 
 			iProcessIndex = -1
 			For Each typProcess In typBOM_NEW.Processes
