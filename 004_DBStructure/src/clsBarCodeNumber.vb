@@ -53,6 +53,7 @@ Public Class clsBarCodeNumber
 
             If Result = False Then
                 typConnection.dbcConnector.RollbackTransaction()
+                sbBarCodeNumber = ""
                 If typConnection.dbcConnector.GetErrorException IsNot Nothing Then
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, vbCritical)
                 End If
@@ -60,6 +61,8 @@ Public Class clsBarCodeNumber
             End If
 
         Catch ex As Exception
+            typConnection.dbcConnector.RollbackTransaction()
+            sbBarCodeNumber = ""
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, vbCritical)
         End Try
         Return sbBarCodeNumber
