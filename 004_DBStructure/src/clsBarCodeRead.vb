@@ -34,6 +34,8 @@ Public Class clsBarCodeRead
                     typBarCodeRead.MapFields = dtrDataRow.Item("MapFields").ToString
                     typBarCodeRead.CharForProduct = dtrDataRow.Item("CharForProduct").ToString
                     typBarCodeRead.CharForProductPart2 = dtrDataRow.Item("CharForProductPart2").ToString
+                    typBarCodeRead.CharForProductPart3 = dtrDataRow.Item("CharForProductPart3").ToString
+                    typBarCodeRead.CharForProductPart4 = dtrDataRow.Item("CharForProductPart4").ToString
                     typBarCodeRead.CharForProductBarcode = dtrDataRow.Item("CharForProductBarcode").ToString
                     typBarCodeRead.CharForBatchLot = dtrDataRow.Item("CharForBatchLot").ToString
                     typBarCodeRead.CharForBatchDate = dtrDataRow.Item("CharForBatchDate").ToString
@@ -627,6 +629,9 @@ Public Class clsBarCodeRead
 
                                 Case .CharForSerialNo
                                     ._SerialNo &= sConst
+
+                                Case .CharForGrade
+                                    ._Grade &= sConst
 
                             End Select
                         End With
