@@ -536,7 +536,7 @@ Partial Public Class clsBatchCard
                 PopulateQtyFromOutstanding(dtvPickParts, typConnection)
             Else
                 dtvPickParts = clsBatchCardLine.InitialisePartsDataview(typConnection)
-                GetPartsList(typBatchCard, typProdAltUOM, dtvPickParts, decPickQty, dtvWastage, typConnection, bExcludeConsumables, False, dicFinishedProds)
+                GetPartsList(typBatchCard, typProdAltUOM, dtvPickParts, decPickQty, dtvWastage, typConnection, True, bExcludeConsumables, dicFinishedProds)
                 dtvPickParts.RowFilter = ""
                 dtvPickParts.Table.AcceptChanges()
 
