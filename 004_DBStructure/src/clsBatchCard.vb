@@ -22,8 +22,8 @@ Partial Public Class clsBatchCard
             ' The capacity UOM code is used only in the breach message.
             strCapacityUOMCode = clsParamVar.GetValue(typConnection, "UNIT_OF_MEASURE", ReturnTypes.Code, typFMWC.CapacityUOMID, ReturnTypes.ID, False, False)
 
-            ' The breach test runs on the parent card's formula quantity. decBatchQuantity is only
-            ' stored as OrigQty.
+            ' The breach test runs on the formula quantity of the card passed in, the card made on
+            ' typFMWC. decBatchQuantity is only stored as OrigQty.
             Dim decMasterBatchQuantity As Decimal = typParentBatchCard.FormulaQty
             typCapacityBreach.OrigQty = decBatchQuantity
             typCapacityBreach.BatchUOMID = lThisUOMID
@@ -134,7 +134,7 @@ Partial Public Class clsBatchCard
             Dim typProdAltUOM As cls_ProdAltUOM 'AltUOM object
             Dim iNoOfCopies As Int32
             Dim decBatchQtyMultiple As Decimal
-            Dim bRetValue As Boolean
+            Dim bRetValue As Boolean = True
             Dim decWastage As Decimal = 0
             Dim lUOMID As Long
             Dim typMasterBatch As New cls_VALLATRO_MasterBatch
@@ -205,7 +205,7 @@ Partial Public Class clsBatchCard
                                                      typProcedure, typProduct, dtvWastage, typConnection)
 
             ' This runs on the unrounded quantity; rounding follows.
-            CheckCapacityFMWorkCentre(typParentBatch, typFormulaLine.ProductID, typFormulaLine.UOMID, typFMWC, decNewBatchQty, dtvWastage, lstCapacityBreach, typConnection)
+            CheckCapacityFMWorkCentre(typBatchCard, typFormulaLine.ProductID, typFormulaLine.UOMID, typFMWC, decNewBatchQty, dtvWastage, lstCapacityBreach, typConnection)
             ' capacity check - end
 
 
@@ -225,12 +225,10 @@ Partial Public Class clsBatchCard
             typBatchCard = clsBatchCard.PopulateBatchHeader(typFormulaLine, typParentBatch, typFMWC, decNewBatchQty, typProdAltUOM, typProcedure, typProduct, dtvWastage, typConnection)
 
             ' The new card's own _CreateSubBatches setting decides its sub-levels, and
-            ' bCreateSubLevels forces all levels. When both run, the later result is returned.
+            ' bCreateSubLevels forces all levels. When both apply, the sub-levels are checked once.
             If typBatchCard._CreateSubBatches Then
-                bRetValue = clsBatchCard.CheckCapacitySubBatchCards(typBatchCard, typBatchCard._CreateAllLevels, lstCapacityBreach, lstMBFormWorkCentres, typConnection)
-            End If
-
-            If bCreateSubLevels Then
+                bRetValue = clsBatchCard.CheckCapacitySubBatchCards(typBatchCard, typBatchCard._CreateAllLevels Or bCreateSubLevels, lstCapacityBreach, lstMBFormWorkCentres, typConnection)
+            ElseIf bCreateSubLevels Then
                 bRetValue = clsBatchCard.CheckCapacitySubBatchCards(typBatchCard, True, lstCapacityBreach, lstMBFormWorkCentres, typConnection)
             End If
 
