@@ -433,8 +433,10 @@ Public Class clsBatchCardLoadSeq
                                 typLoadSeq.SeqUsedQty += dUsedQty
                                 dUsedQty = 0
                             ElseIf dUsedQty > typLoadSeq.Quantity Then
-                                typLoadSeq.SeqUsedQty += typLoadSeq.Quantity
-                                dUsedQty = dUsedQty - typLoadSeq.Quantity
+                                If typLoadSeq.Quantity > 0 Then
+                                    typLoadSeq.SeqUsedQty += typLoadSeq.Quantity
+                                    dUsedQty = dUsedQty - typLoadSeq.Quantity
+                                End If
                             Else
                                 typLoadSeq.SeqUsedQty += dUsedQty
                                 dUsedQty = 0
