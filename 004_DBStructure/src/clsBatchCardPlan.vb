@@ -21,8 +21,8 @@ Public Class clsBatchCardPlan
             typVALLATRO_BatchCardPlan.BatchCardID = drRow.Item("BatchCardID")
             typVALLATRO_BatchCardPlan.WorkCentreID = drRow.Item("WorkCentreID")
             typVALLATRO_BatchCardPlan.ShiftID = drRow.Item("ShiftID")
-            typVALLATRO_BatchCardPlan.BatchDateTime = drRow.Item("BatchDateTime")
-            typVALLATRO_BatchCardPlan.ShiftStartDate = drRow.Item("ShiftStartDate")
+            If Not IsDBNull(drRow.Item("BatchDateTime")) Then typVALLATRO_BatchCardPlan.BatchDateTime = drRow.Item("BatchDateTime")
+            If Not IsDBNull(drRow.Item("ShiftStartDate")) Then typVALLATRO_BatchCardPlan.ShiftStartDate = drRow.Item("ShiftStartDate")
             typVALLATRO_BatchCardPlan.DurationHours = drRow.Item("DurationHours")
             typVALLATRO_BatchCardPlan.Quantity = drRow.Item("Quantity")
             typVALLATRO_BatchCardPlan.UOMID = drRow.Item("UOMID")
@@ -71,11 +71,11 @@ Public Class clsBatchCardPlan
                         typVALLATRO_BatchCardPlan.Quantity = .Item("Quantity")
                         typVALLATRO_BatchCardPlan.UOMID = .Item("UOMID")
                         'Read only fields
-                        typVALLATRO_BatchCardPlan._StatusID = .Item("StatusID")
-                        typVALLATRO_BatchCardPlan._CompletedQty = .Item("QtyCompleted")
-                        typVALLATRO_BatchCardPlan._FMWorkCentreID = .Item("FMWorkCentreID")
-                        typVALLATRO_BatchCardPlan._FormulaID = .Item("FormulaID")
-                        typVALLATRO_BatchCardPlan._ProductID = .Item("ProductID")
+                        typVALLATRO_BatchCardPlan._StatusID = Val(.Item("StatusID").ToString)
+                        typVALLATRO_BatchCardPlan._CompletedQty = If(IsDBNull(.Item("QtyCompleted")), 0, .Item("QtyCompleted"))
+                        typVALLATRO_BatchCardPlan._FMWorkCentreID = Val(.Item("FMWorkCentreID").ToString)
+                        typVALLATRO_BatchCardPlan._FormulaID = Val(.Item("FormulaID").ToString)
+                        typVALLATRO_BatchCardPlan._ProductID = Val(.Item("ProductID").ToString)
                     End With
             End Select
 
@@ -122,7 +122,7 @@ Public Class clsBatchCardPlan
             ' of BatchDateTime. When a row matches, the incoming entry is folded into it and no
             ' new row is created.
             If ExistVALLATRO_BatchCardPlan(typVALLATRO_BatchCardPlan, typConnection, lCheckBatchCardPlanID) Then
-                If bMerge Then
+                If bMerge AndAlso lCheckBatchCardPlanID <> typVALLATRO_BatchCardPlan.ID Then
                     Dim typExistingVALLATRO_BatchCardPlan = GetVALLATRO_BatchCardPlan(lCheckBatchCardPlanID, typConnection)
                     ' This changes the caller's object in place. For example, an incoming 50 units
                     ' over 2 hours merged with an existing 30 units over 1.5 hours is saved as 80
