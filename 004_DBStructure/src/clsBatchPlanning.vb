@@ -895,7 +895,7 @@ Public Class clsBatchPlanning
                     bSuccess = FindBatchCardPlanSchedule(bStartDateOK, typConnection)
                     If bSuccess = False Then
                         ' The second argument is True in every mode except FirstShiftOnly.
-                        RemoveProcessingSchedules(False, False = (ScheduleContents = eBatchSchedulingContents.FirstShiftOnly), typConnection)
+                        RemoveProcessingSchedules(ScheduleContents <> eBatchSchedulingContents.FirstShiftOnly And ScheduleContents <> eBatchSchedulingContents.NoWrite, False = (ScheduleContents = eBatchSchedulingContents.FirstShiftOnly), typConnection)
                         ProcessBatchWhenCannotBeScheduled(True, typConnection)
                         If bStartDateOK Then
                             Dim dtNextStart As Date = DatePossibleStart.Value
@@ -961,19 +961,22 @@ Public Class clsBatchPlanning
 
             If bSuccess = False Then Exit Try
             bSuccess = LoadBufferCurrentSchedules(typConnection, False)
-            bSuccess = ProcessBatchWhenCannotBeScheduled(True, typConnection, decActualCompletedQTY)
-
-            If bSuccess And bWriteOutCompletionSchedules Then
+            If bSuccess = False Then Exit Try
+            ' False from the replay means quantity is left to schedule, not a failure, so it only
+            ' keeps the completion schedules from being written out.
+            If ProcessBatchWhenCannotBeScheduled(True, typConnection, decActualCompletedQTY) And bWriteOutCompletionSchedules Then
                 bSuccess = clsPlanningCommon.WriteOutBufferCurrentSchedules(_dtvCurrentSchedules, typConnection, PlannedNewBatchPlanIDs, BatchCardPlanID, False)
             End If
 
             _bAligningRealSchedule = False 'Finished running InitializeProcessing for aligning
 
-            Return True
+            Return bSuccess
 
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
             Exit Try
+        Finally
+            _bAligningRealSchedule = False
         End Try
 
         Return bSuccess
@@ -1170,7 +1173,7 @@ Public Class clsBatchPlanning
             If ScheduleContents = eBatchSchedulingContents.CompletionSchedulesOnly And _bAligningRealSchedule = False Then
                 Dim bAllComplete As Boolean = True
                 _typBatchCard = clsPlanningCommon.GetBatchCardFromBuffer(BatchCardID, _sdBuffer_BatchCard, typConnection, True)
-                Dim ds As DataSet = GetBatchCardCompletions(BatchCardID, typConnection)
+                Dim ds As DataSet = GetBatchCardCompletions(BatchCardID, typConnection).Copy()
                 Dim llPlans As List(Of cls_VALLATRO_BatchCardPlan) = clsBatchCardPlan.GetVALLATRO_BatchCardPlans(BatchCardID, typConnection)
                 Dim llData As List(Of DataRow) = ds.Tables(0).AsEnumerable.ToList
                 _decTotalCompletedQTY = 0
@@ -1187,9 +1190,9 @@ Public Class clsBatchPlanning
                             bcpThis.Quantity >= rowThis("CompletedQty") AndAlso
                             bcpThis.ShiftStartDate = rowThis("MinShiftStartDate") Then
                             bFound = True
-                            ' This lowers the value inside the cached completions DataSet. Later
-                            ' reads of this card's completions in the same buffer see the lowered
-                            ' figure.
+                            ' This lowers the value in a copy of the cached completions DataSet.
+                            ' Later reads of this card's completions in the same buffer see the
+                            ' recorded figure.
                             rowThis("CompletedQty") -= bcpThis.Quantity
                             Exit For
                         End If
@@ -1441,9 +1444,9 @@ Public Class clsBatchPlanning
     ''' <summary>
     ''' Removes this run's plans. With file buffers the view is reverted in memory, and with
     ''' bRemoveFixedEntries the Planned lists are cleared as well. Otherwise rows are deleted by
-    ''' card or by plan ID, the view is reloaded, and the block count is reset while the Planned
-    ''' lists are kept. The result is True unless an exception occurs, whether or not anything was
-    ''' deleted.
+    ''' card or by plan ID, the view is reloaded, and the block count is reset and the Planned
+    ''' lists are cleared. The result is True unless an exception occurs or the delete fails,
+    ''' whether or not anything was deleted.
     ''' </summary>
     Private Function RemoveProcessingSchedules(bDeleteBatchCardID As Boolean, bRemoveFixedEntries As Boolean, typConnection As IConnectionVars, Optional ByRef lTopMostMasterBatchID As Long = 0,
                             Optional ByRef iDependencyDepth As Integer = 0, Optional ByRef lBatchPlanHeaderID As Long = 0) As Boolean
@@ -1483,11 +1486,20 @@ Public Class clsBatchPlanning
                     sSQL = clsBatchCardPlan.GetSQL_Delete_VALLATRO_BatchCardPlan(sWhere, typConnection)
 
                     bSuccess = typConnection.dbcConnector.ExecSQL(sSQL)
+                    If bSuccess = False Then Exit Try
                 End If
                 lBatchPlanHeaderID = lTempBatchPlanHeaderID
                 'Resync the Current schedules buffer
                 LoadBufferCurrentSchedules(typConnection, True)
 
+                PlannedDuration.Clear()
+                PlannedNewBatchPlanIDs.Clear()
+                PlannedQtyUOMID.Clear()
+                PlannedQuantity.Clear()
+                PlannedShifts.Clear()
+                PlannedShiftStart.Clear()
+                PlannedStartDates.Clear()
+                PlannedWorkCentres.Clear()
 
                 _iNumberScheduledBlocks = 0
 
@@ -2688,6 +2700,7 @@ Public Class clsBatchPlanning
             bLoopingForInitialDay = False
             dtOriginalDateToExamine = dtDateToExamine
 
+            If typInWorkCentre.PreferredShifts.Any(Function(w) bPreferredShiftsOnly = False OrElse w.Preference > 0) = False Then Exit Try
             'THIS WILL GET THE NEXT AVAILABLE shift in the Work Centre.
             Do While bFoundShiftOnDay = False And (bFindTHISShiftOnly = False Or
                                          bFindTHISShiftOnly = True And bFoundNext = False)
