@@ -155,7 +155,10 @@ Public Class clsBinLocation
 
             If bWIthinTxn = False Then
                 If bRetVal Then
-                    typConnection.dbcConnector.CommitTransaction()
+                    bRetVal = typConnection.dbcConnector.CommitTransaction()
+                End If
+
+                If bRetVal Then
                     Return True
                 Else
                     typConnection.dbcConnector.RollbackTransaction()
@@ -169,6 +172,10 @@ Public Class clsBinLocation
             End If
 
         Catch ex As Exception
+            If bWIthinTxn = False Then
+                typConnection.dbcConnector.RollbackTransaction()
+            End If
+
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex,
                                                  MsgBoxStyle.Critical)
             Return False
@@ -234,6 +241,8 @@ Public Class clsBinLocation
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex,
                                                  MsgBoxStyle.Critical)
         End Try
+
+        Return New cls_WMS_BinLocation
     End Function
 
     Public Shared Function GetWMS_BinLocations(sCondition As String, typConnection As IConnectionVars, Optional bHeaderOnly As Boolean = False) As List(Of cls_WMS_BinLocation)
