@@ -73,6 +73,9 @@ Public Class clsBinLocationAllergen
                 typBinLocationAllergen.BinLocationID = typBinLocation.ID
                 sSQL = GetSQL_Insert_WMS_BinLocationAllergen(typBinLocationAllergen, typConnection)
                 boolReturn = typConnection.dbcConnector.ExecTransaction(sSQL)
+                If boolReturn = False Then
+                    Return False
+                End If
             Next
         Catch Exc As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, Exc, MsgBoxStyle.Critical)
