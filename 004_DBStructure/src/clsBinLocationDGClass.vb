@@ -71,7 +71,7 @@ Public Class clsBinLocationDGClass
                 ' against this bin.
                 typBinLocationDGClass.BinLocationID = typBinLocation.ID
                 sSQL = GetSQL_Insert_WMS_BinLocationDGClass(typBinLocationDGClass, typConnection)
-                boolReturn = typConnection.dbcConnector.ExecTransaction(sSQL)
+                boolReturn = typConnection.dbcConnector.ExecTransaction(sSQL) And boolReturn
             Next
         Catch Exc As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, Exc, MsgBoxStyle.Critical)
