@@ -156,7 +156,7 @@ Public Class clsBinLocationPoison
             sQuery += " WHERE "
             sQuery += " [ID] "
             sQuery += " = "
-            sQuery += typCurrentWMS_BinLocationPoison.ID
+            sQuery &= typCurrentWMS_BinLocationPoison.ID
 
             typCurrentWMS_BinLocationPoison = Nothing
 
