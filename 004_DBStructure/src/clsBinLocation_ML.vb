@@ -71,10 +71,10 @@ Public Class clsBinLocation_ML
             sQuery += " WHERE "
             sQuery += " [WMS_BinLocationID] "
             sQuery += " = "
-            sQuery += typCurrentWMS_BinLocation.ID
+            sQuery &= typCurrentWMS_BinLocation.ID
             sQuery += " AND "
             sQuery += " [LanguageID] = "
-            sQuery += typConnection.chlHandler.Language.CurrentLanguageID
+            sQuery &= typConnection.chlHandler.Language.CurrentLanguageID
 
             typCurrentWMS_BinLocation = Nothing
         Catch ex As Exception
