@@ -369,6 +369,8 @@ Public Class clsBulkSalesPickSipPrint : Implements IDisposable
                                     Exit For
                                 End If
                             Else
+                                Dim iBinLineStart As Integer = strbLines.Length
+                                Dim iSectionStart As Integer = iSectionHeight
                                 ' The 5 unit gap separates bin groups. It is skipped for the first
                                 ' bin line on a page, where iCurrentHeight still equals the height
                                 ' at entry.
@@ -410,6 +412,14 @@ Public Class clsBulkSalesPickSipPrint : Implements IDisposable
                                 If _bLineContinued = False Then
                                     Dim iLineDGDetailHeight As Integer = 0
                                     strbLines.Append(GetLineDGDetail(iAvailable, iCurrentHeight, iLineDGDetailHeight, typConnection))
+                                    ' When the DG block does not fit, the bin line is taken back so
+                                    ' the whole group starts on the next page.
+                                    If _bMoreToCome Then
+                                        strbLines.Length = iBinLineStart
+                                        iSectionHeight = iSectionStart
+                                        _bLineContinued = False
+                                        Exit For
+                                    End If
                                     ' The caller advances its own height and remaining space from
                                     ' iSectionHeight. GetLineDGDetail receives iHeight and
                                     ' iAvailable by value.
@@ -475,11 +485,11 @@ Public Class clsBulkSalesPickSipPrint : Implements IDisposable
             ' Reads the shared row counter, so this is only valid while GetLines is positioned on
             ' the row being drawn. When a product has several DG rows, only the first is used.
             _dtvDGData.RowFilter = "ProductID=" & _dtvBinDetails.Item(_iBinLineCounter).Item("ProductID")
-            If iAvailable < iDGHeight Then
+            If _dtvDGData.Count = 0 Then
+                Return ""
+            ElseIf iAvailable < iDGHeight Then
                 _bMoreToCome = True
                 _bLineContinued = True
-                Return ""
-            ElseIf _dtvDGData.Count = 0 Then
                 Return ""
             Else
                 Dim decTotalWeight As Decimal
@@ -594,7 +604,7 @@ Public Class clsBulkSalesPickSipPrint : Implements IDisposable
             sSQL &= " AND [GradeParam_ML].[LanguageID] = " & sysInfo.CurrentLanguageID
             sSQL &= " LEFT JOIN WMS_ProdWHBatchBin ON WMS_ProdWHBatchBin.ID = SalesOrderBatchDetail.ProdWHBatchBinID "
             sSQL &= " LEFT JOIN WMS_BinLocation ON WMS_BinLocation.ID = WMS_ProdWHBatchBin.BinLocationID "
-            sSQL &= " LEFT JOIN WMS_BinLocation_ML ON WMS_BinLocation_ML.WMS_BinLocationID = WMS_BinLocation.ID "
+            sSQL &= " LEFT JOIN WMS_BinLocation_ML ON (WMS_BinLocation_ML.WMS_BinLocationID = WMS_BinLocation.ID AND WMS_BinLocation_ML.LanguageID = " & sysInfo.CurrentLanguageID & ") "
             sSQL &= " LEFT JOIN PickUpDeliveryArea ON PickUpDeliveryArea.ID = SalesOrder.DestinationAreaID "
             sSQL &= " LEFT JOIN PickUpDeliveryArea_ML ON (PickUpDeliveryArea_ML.PickUpDeliveryAreaID = PickUpDeliveryArea.ID AND PickUpDeliveryArea_ML.LanguageID = " & sysInfo.CurrentLanguageID & ") "
             sSQL &= " LEFT JOIN Product ON Product.ID = SalesOrderLine.ProductID "
