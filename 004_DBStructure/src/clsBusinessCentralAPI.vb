@@ -8,7 +8,7 @@ Imports Newtonsoft.Json
 ''' cannot tell an error from having no new entries.
 ''' </summary>
 Public Class clsBusinessCentralAPI
-    Public Property BusinessCentralAPIURLBase As String = "https://api.businesscentral.dynamics.com/v2.0/YOUR_TENANT_ID/SANDBOX/ODataV4/Company(''CRONUS AU'')/"
+    Public Property BusinessCentralAPIURLBase As String = "https://api.businesscentral.dynamics.com/v2.0/YOUR_TENANT_ID/SANDBOX/ODataV4/Company('CRONUS AU')/"
 
     Private ReadOnly Property AuthTokenUri As Uri = New Uri("https://login.microsoftonline.com/YOUR_TENANT_ID/oauth2/v2.0/token")
     Public Property ClientID As String = "YOUR_CLIENT_ID"
@@ -64,7 +64,7 @@ Public Class clsBusinessCentralAPI
                 ' Blocks until the response arrives. Exceptions come wrapped in an
                 ' AggregateException and are caught below.
                 Dim Response As HttpResponseMessage = client.GetAsync(requestUri).Result
-                ' A non-success status is not logged and gives the same empty list as no new
+                ' A non-success status is logged and gives the same empty list as no new
                 ' entries.
                 If Response.IsSuccessStatusCode Then
                     ' If the body has no "value" array, this returns Nothing instead of an empty
@@ -72,6 +72,8 @@ Public Class clsBusinessCentralAPI
                     Dim CustomerInvoice As List(Of cls_Cust_LedgerEntry) = (JsonConvert.DeserializeObject(Of RootObject(Of cls_Cust_LedgerEntry))(Response.Content.ReadAsStringAsync.Result)).value
                     Return CustomerInvoice
                 Else
+                    typConnection.chlHandler.LogError(System.Reflection.MethodBase.GetCurrentMethod.Name, $"Response Status Code: {CInt(Response.StatusCode)}")
+                    typConnection.chlHandler.LogError(System.Reflection.MethodBase.GetCurrentMethod.Name, $"Error: {Response.Content.ReadAsStringAsync().Result}")
                     Return New List(Of cls_Cust_LedgerEntry)
                 End If
             End Using
@@ -98,6 +100,8 @@ Public Class clsBusinessCentralAPI
                     Dim VendorInvoice As List(Of cls_VendorLedgerEntry) = (JsonConvert.DeserializeObject(Of RootObject(Of cls_VendorLedgerEntry))(Response.Content.ReadAsStringAsync.Result)).value
                     Return VendorInvoice
                 Else
+                    typConnection.chlHandler.LogError(System.Reflection.MethodBase.GetCurrentMethod.Name, $"Response Status Code: {CInt(Response.StatusCode)}")
+                    typConnection.chlHandler.LogError(System.Reflection.MethodBase.GetCurrentMethod.Name, $"Error: {Response.Content.ReadAsStringAsync().Result}")
                     Return New List(Of cls_VendorLedgerEntry)
                 End If
             End Using
