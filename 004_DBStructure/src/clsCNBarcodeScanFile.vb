@@ -142,6 +142,8 @@ Public Class clsCNBarcodeScanFile
                 Return False
             End If
         Catch ex As Exception
+            bolSuccess = False
+            typConnection.dbcConnector.RollbackTransaction()
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
 
