@@ -645,7 +645,6 @@ Public Class clsCNPreDelivery
                 sNote = " dbo.GetPreDeliveryForConsignment(" & typLine.CNPreDeliveryID & "," & typLine.ConsignmentID & ")"
             End If
             If _ynCopyInstructions = 1 And typLine.Notes <> "" Then
-                If _ynCopyPreDelLines <> 1 Then Return True
                 If sNote <> "" Then sNote &= " + "
                 ' The notes are quoted by Str2SQL with a trailing CrLf and joined after the
                 ' summary with SQL +. For example, the summary followed by "Ring first" and a CrLf
