@@ -45,7 +45,7 @@ Public Class clsCNQuoteLine
 
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
-            Return False
+            Return ""
         End Try
     End Function
     ''' <summary>
@@ -208,7 +208,7 @@ Public Class clsCNQuoteLine
         objDS.Tables(0).Columns.Add(New DataColumn("ID", GetType(Long)))
         objDS.Tables(0).Columns.Add(New DataColumn("ConsignmentID", GetType(Long)))
         objDS.Tables(0).Columns.Add(New DataColumn("LineNumber", GetType(Long)))
-        objDS.Tables(0).Columns.Add(New DataColumn("Reference", GetType(Long)))
+        objDS.Tables(0).Columns.Add(New DataColumn("Reference", GetType(String)))
         objDS.Tables(0).Columns.Add(New DataColumn("ProductID", GetType(Long)))
         objDS.Tables(0).Columns.Add(New DataColumn("Description", GetType(String)))
         objDS.Tables(0).Columns.Add(New DataColumn("CommodityID", GetType(Long)))
@@ -334,8 +334,8 @@ Public Class clsCNQuoteLine
             sSQL &= ", [Pallets] "
             sSQL &= ", [PalletTypeID], "
             sSQL &= typConnection.chlHandler.GenerateMLFieldStatement("Code", "PalletParam", "PalletParam_ML", "PalletType")
-            sSQL &= ", [PalletSpaces] "
-            sSQL &= "  [Weight] "
+            sSQL &= "  [PalletSpaces] "
+            sSQL &= ", [Weight] "
             sSQL &= ", [Width] "
             sSQL &= ", [Length] "
             sSQL &= ", [Height] "
@@ -358,8 +358,8 @@ Public Class clsCNQuoteLine
             sSQL &= ", [QtPallets] "
             sSQL &= ", [QtPalletTypeID], "
             sSQL &= typConnection.chlHandler.GenerateMLFieldStatement("Code", "QtPalletParam", "QtPalletParam_ML", "QtPalletType")
-            sSQL &= ", [QtPalletSpaces] "
-            sSQL &= "  [QtWeight] "
+            sSQL &= "  [QtPalletSpaces] "
+            sSQL &= ", [QtWeight] "
             sSQL &= ", [QtWidth] "
             sSQL &= ", [QtLength] "
             sSQL &= ", [QtHeight] "
