@@ -16,10 +16,13 @@ Public Class clsCNQuotePrinting
         Try
 
             Dim frmLANTAVIAForms As New clsLANTAVIAForms(typConnection, LANTAVIA.Enums.enumLANTAVIAFormsReportItem.rptTMSConsignmentQuote)
-            frmLANTAVIAForms.Criteria("ConsignmentID") = lConsignmentID
-            frmLANTAVIAForms.SetLegacyArguments(lConsignmentID)
-            frmLANTAVIAForms.Print()
-            frmLANTAVIAForms.Dispose()
+            Try
+                frmLANTAVIAForms.Criteria("ConsignmentID") = lConsignmentID
+                frmLANTAVIAForms.SetLegacyArguments(lConsignmentID)
+                frmLANTAVIAForms.Print()
+            Finally
+                frmLANTAVIAForms.Dispose()
+            End Try
 
 
         Catch ex As Exception
@@ -217,6 +220,7 @@ Public Class clsCNQuotePrinting
 
             ' The print settings come from the template lookup in GetPrintingData.
             tmpPrinting.PrintPreview(sPrintFormat, typConnection.chlHandler.ApplicationObject, hSPrintSettings, Nothing)
+            bReturn = True
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
