@@ -565,7 +565,7 @@ Public Class clsCRM_Notes
 
             ' An empty Detail produces no pages and no preview. GetWrapText must report a positive
             ' count in lLengthOfTextPrinted, or the position never advances.
-            Do While lCurDetailChar > 0 And lCurDetailChar < typNotes.Detail.Length
+            Do While lCurDetailChar > 0 And lCurDetailChar <= typNotes.Detail.Length
 
                 Dim sCurDetailText As String
 
@@ -615,6 +615,7 @@ Public Class clsCRM_Notes
                 Next
 
                 clsPrinting.PrintPreviewObject.PrintPreview(asDetail, typConnection.chlHandler.ApplicationObject, sngLineHeights,)
+                bPrint = True
             End If
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex)
