@@ -193,11 +193,10 @@ Public Class clsCashReceiptsHeader
                 sSQLCode = sSQLCode & ", " & typConnection.dbcConnector.Str2SQL(.PaymentReference)
                 sSQLCode = sSQLCode & ", " & .PaymentMethodID
                 sSQLCode = sSQLCode & ", " & .BankAccountID
-                ' Decimal and Double values are concatenated using the current culture. The thread
-                ' culture must use '.' as the decimal separator: under a comma culture, 1234.5
-                ' becomes "1234,5" and splits into two values, shifting every later column.
-                sSQLCode = sSQLCode & ", " & .TotalAmount
-                sSQLCode = sSQLCode & ", " & .SettlementDiscount
+                ' Decimal and Double values are written with the invariant culture, so 1234.5 stays
+                ' "1234.5" under a comma culture instead of splitting into two values.
+                sSQLCode = sSQLCode & ", " & .TotalAmount.ToString(InvariantCulture)
+                sSQLCode = sSQLCode & ", " & .SettlementDiscount.ToString(InvariantCulture)
                 sSQLCode = sSQLCode & ", " & .IsPercentageDiscount
                 ' CreatedDate always comes from the server clock on insert, and the object's
                 ' CreatedDate is ignored.
@@ -211,9 +210,9 @@ Public Class clsCashReceiptsHeader
                 sSQLCode = sSQLCode & ", " & typConnection.dbcConnector.Str2SQL(.CreditCardNameOnCard)
                 sSQLCode = sSQLCode & ", " & typConnection.dbcConnector.Date2SQL(.CreditCardExpiryDate)
                 sSQLCode = sSQLCode & ", " & .IsDistributed
-                sSQLCode = sSQLCode & ", " & .UnAllocatedCash
-                sSQLCode = sSQLCode & ", " & .UnAllocatedDiscount
-                sSQLCode = sSQLCode & ", " & .UnAllocatedAdjustment
+                sSQLCode = sSQLCode & ", " & .UnAllocatedCash.ToString(InvariantCulture)
+                sSQLCode = sSQLCode & ", " & .UnAllocatedDiscount.ToString(InvariantCulture)
+                sSQLCode = sSQLCode & ", " & .UnAllocatedAdjustment.ToString(InvariantCulture)
                 sSQLCode = sSQLCode & ", " & typConnection.dbcConnector.Str2SQL(.BatchReferenceNo)
                 sSQLCode = sSQLCode & ", " & .GLPeriodID
                 sSQLCode = sSQLCode & ", " & .ReconciliatedFlag
@@ -222,8 +221,8 @@ Public Class clsCashReceiptsHeader
                 sSQLCode = sSQLCode & ", " & .VoucherID
                 sSQLCode = sSQLCode & ", " & .ProFormaInvoiceID
                 sSQLCode = sSQLCode & ", " & .CurrencyID
-                sSQLCode = sSQLCode & ", " & .ExchangeRate
-                sSQLCode = sSQLCode & ", " & .ChangeGiven
+                sSQLCode = sSQLCode & ", " & .ExchangeRate.ToString(InvariantCulture)
+                sSQLCode = sSQLCode & ", " & .ChangeGiven.ToString(InvariantCulture)
                 sSQLCode = sSQLCode & ", " & typConnection.dbcConnector.Str2SQL(.AfterpayOrderNo)
                 sSQLCode = sSQLCode & ", " & .WarehouseID
                 sSQLCode = sSQLCode & " ) "
@@ -273,8 +272,8 @@ Public Class clsCashReceiptsHeader
                 sSQLCode = sSQLCode & ", [PaymentReference] = " & typConnection.dbcConnector.Str2SQL(.PaymentReference)
                 sSQLCode = sSQLCode & ", [PaymentMethodID] = " & .PaymentMethodID
                 sSQLCode = sSQLCode & ", [BankAccountID] = " & .BankAccountID
-                sSQLCode = sSQLCode & ", [TotalAmount] = " & .TotalAmount
-                sSQLCode = sSQLCode & ", [SettlementDiscount] = " & .SettlementDiscount
+                sSQLCode = sSQLCode & ", [TotalAmount] = " & .TotalAmount.ToString(InvariantCulture)
+                sSQLCode = sSQLCode & ", [SettlementDiscount] = " & .SettlementDiscount.ToString(InvariantCulture)
                 sSQLCode = sSQLCode & ", [IsPercentageDiscount] = " & .IsPercentageDiscount
                 ' Unlike the insert, the update writes the object's CreatedDate back. The object
                 ' should therefore carry the value loaded by Populate, or the stored creation date
@@ -289,9 +288,9 @@ Public Class clsCashReceiptsHeader
                 sSQLCode = sSQLCode & ", [CreditCardNameOnCard] = " & typConnection.dbcConnector.Str2SQL(.CreditCardNameOnCard)
                 sSQLCode = sSQLCode & ", [CreditCardExpiryDate] = " & typConnection.dbcConnector.Date2SQL(.CreditCardExpiryDate)
                 sSQLCode = sSQLCode & ", [IsDistributed] = " & .IsDistributed
-                sSQLCode = sSQLCode & ", [UnAllocatedCash] = " & .UnAllocatedCash
-                sSQLCode = sSQLCode & ", [UnAllocatedDiscount] = " & .UnAllocatedDiscount
-                sSQLCode = sSQLCode & ", [UnAllocatedAdjustment] = " & .UnAllocatedAdjustment
+                sSQLCode = sSQLCode & ", [UnAllocatedCash] = " & .UnAllocatedCash.ToString(InvariantCulture)
+                sSQLCode = sSQLCode & ", [UnAllocatedDiscount] = " & .UnAllocatedDiscount.ToString(InvariantCulture)
+                sSQLCode = sSQLCode & ", [UnAllocatedAdjustment] = " & .UnAllocatedAdjustment.ToString(InvariantCulture)
                 sSQLCode = sSQLCode & ", [BatchReferenceNo] = " & typConnection.dbcConnector.Str2SQL(.BatchReferenceNo)
                 sSQLCode = sSQLCode & ", [GLPeriodID] = " & .GLPeriodID
                 ' ReconciliatedFlag and BankDepositID are not in this SET list, so an update keeps
@@ -301,8 +300,8 @@ Public Class clsCashReceiptsHeader
                 sSQLCode = sSQLCode & ", [VoucherID] = " & .VoucherID
                 sSQLCode = sSQLCode & ", [ProFormaInvoiceID] = " & .ProFormaInvoiceID
                 sSQLCode = sSQLCode & ", [CurrencyID] = " & .CurrencyID
-                sSQLCode = sSQLCode & ", [ExchangeRate] = " & .ExchangeRate
-                sSQLCode = sSQLCode & ", [ChangeGiven] = " & .ChangeGiven
+                sSQLCode = sSQLCode & ", [ExchangeRate] = " & .ExchangeRate.ToString(InvariantCulture)
+                sSQLCode = sSQLCode & ", [ChangeGiven] = " & .ChangeGiven.ToString(InvariantCulture)
                 sSQLCode = sSQLCode & ", [AfterpayOrderNo] = " & typConnection.dbcConnector.Str2SQL(.AfterpayOrderNo)
                 sSQLCode = sSQLCode & ", [WarehouseID] = " & .WarehouseID
                 sSQLCode = sSQLCode & " WHERE "
