@@ -205,6 +205,7 @@ Public Class clsCheckPricingCode : Implements IDisposable
         Try
             'if the pricing code is a quantity break, then we need to make sure all 
             'quantity breaks are linked to an effective date
+            If _typPricingCodeParam Is Nothing OrElse _typPricingCodeParam.ID <= 0 Then Exit Try
             If _bIsQtyBreak Then
                 bPassedIntegrity = CheckQtyBreakLinks()
                 If bPassedIntegrity = False Then Exit Try
