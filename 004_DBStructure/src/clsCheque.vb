@@ -148,6 +148,8 @@ Public Class clsCheque
             End If
 
         Catch ex As Exception
+            bResult = False
+            typConnection.dbcConnector.RollbackTransaction()
             typConnection.chlHandler.Err_Handler(Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
 
@@ -225,7 +227,7 @@ Public Class clsCheque
                 sSQL = sSQL & ", [CreditorID] = " & CStr(.CreditorID) & vbNewLine
                 sSQL = sSQL & ", [ChequeDate] = " & typConnection.dbcConnector.Date2SQL(.ChequeDate) & vbNewLine
                 sSQL = sSQL & ", [StatusID] = " & CStr(.StatusID) & vbNewLine
-                sSQL = sSQL & ", [Amount] = " & CStr(.Amount) & vbNewLine
+                sSQL = sSQL & ", [Amount] = " & .Amount.ToString(Globalization.CultureInfo.InvariantCulture) & vbNewLine
                 sSQL = sSQL & ", [StatusChangedBy] = " & CStr(.StatusChangedBy) & vbNewLine
                 sSQL = sSQL & ", [WrittenBy] = " & CStr(.WrittenBy) & vbNewLine
                 ' WrittenTxnDate is set from the server clock; the entity's own WrittenTxnDate is
@@ -289,7 +291,7 @@ Public Class clsCheque
                 sSQL = sSQL & ", " & CStr(.CreditorID)
                 sSQL = sSQL & ", " & typConnection.dbcConnector.Date2SQL(.ChequeDate)
                 sSQL = sSQL & ", " & CStr(.StatusID)
-                sSQL = sSQL & ", " & CStr(.Amount)
+                sSQL = sSQL & ", " & .Amount.ToString(Globalization.CultureInfo.InvariantCulture)
                 sSQL = sSQL & ", " & CStr(.StatusChangedBy)
                 sSQL = sSQL & ", " & CStr(.WrittenBy)
                 sSQL = sSQL & ", " & typConnection.dbcConnector.Date2SQL(.WrittenTxnDate)
@@ -369,7 +371,7 @@ Public Class clsCheque
             sSQL = sSQL & " , ChequeRunID = " & CStr(typCheque.ChequeRunID)
             sSQL = sSQL & " , ChequeDate = " & typConnection.dbcConnector.Date2SQL(typCheque.ChequeDate)
             sSQL = sSQL & " , WrittenTxnDate = " & typConnection.dbcConnector.Date2SQL(typCheque.WrittenTxnDate)
-            sSQL = sSQL & " , Amount = " & CStr(typCheque.Amount)
+            sSQL = sSQL & " , Amount = " & typCheque.Amount.ToString(Globalization.CultureInfo.InvariantCulture)
             sSQL = sSQL & " , PromptPaymentID = " & CStr(typCheque.PromptPaymentID)
             sSQL = sSQL & ", RemittanceNotPrint = " & CStr(typCheque.RemittanceNotPrint)
             sSQL = sSQL & " WHERE ID = " & CStr(typCheque.ID)
@@ -396,7 +398,7 @@ Public Class clsCheque
             sSQL = sSQL & " SET StatusID = " & CStr(lStatusID)
             sSQL = sSQL & " , CreditorID = " & CStr(lCreditorID)
             sSQL = sSQL & " , ChequeDate = " & typConnection.dbcConnector.Date2SQL(dteChequeDate)
-            sSQL = sSQL & " , Amount = " & CStr(decAmount)
+            sSQL = sSQL & " , Amount = " & decAmount.ToString(Globalization.CultureInfo.InvariantCulture)
             sSQL = sSQL & " , StatusChangedBy = " & CStr(typConnection.chlHandler.UserID)
             sSQL = sSQL & " , WrittenBy = " & CStr(typConnection.chlHandler.UserID)
             sSQL = sSQL & " , WrittenTxnDate = getdate() "
