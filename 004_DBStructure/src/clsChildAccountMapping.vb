@@ -105,11 +105,14 @@ Public Class clsChildAccountMapping
                     Return False
                 End If
                 If Not typChildDatabase.BeginTransaction() Then
+                    typChildDatabase.CloseDatabase()
                     Return False
                 End If
             End With
 
             If Not typConnection.dbcConnector.BeginTransaction Then
+                typChildDatabase.RollbackTransaction()
+                typChildDatabase.CloseDatabase()
                 Return False
             End If
 
