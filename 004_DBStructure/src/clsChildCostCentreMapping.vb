@@ -138,10 +138,13 @@ Public Class clsChildCostCentreMapping
                 ' The subsidiary transaction is begun before the group one, and both stay open
                 ' until the commits below.
                 If dbcSQLChild.BeginTransaction = False Then
+                    dbcSQLChild.CloseDatabase()
                     Return False
                 End If
             End With
             If typConnection.dbcConnector.BeginTransaction = False Then
+                dbcSQLChild.RollbackTransaction()
+                dbcSQLChild.CloseDatabase()
                 Return False
             End If
             ' The loop stops at the first failed statement, leaving the rest of the list unsaved.
