@@ -542,7 +542,8 @@ Public Class clsClientPreferences
             ' The entry is stale once its load time is more than 60 minutes old. Example: loaded
             ' at 09:00, checked at 10:01, cut-off 09:01, so it reloads. Checked at 09:59, cut-off
             ' 08:59, so the cached value is kept.
-            If typCachedPref.LastUpdateCheck < Now.AddMinutes(-60) AndAlso typConnection.dbcConnector IsNot Nothing Then
+            ' An entry left as Nothing by a failed load is reloaded at once.
+            If typCachedPref Is Nothing OrElse (typCachedPref.LastUpdateCheck < Now.AddMinutes(-60) AndAlso typConnection.dbcConnector IsNot Nothing) Then
                 Dim tmp As cls_CachedPrefs = LoadCachedPrefs(typConnection, sClientPrefName)
                 ' TryUpdate replaces the entry only if it is still the stale object read above. If
                 ' another thread refreshed it first, or ResetPref removed it, nothing is stored.
@@ -858,10 +859,11 @@ Public Class clsClientPreferences
                 If bInsert Then
                     sSQL &= clsClientPreferences.GetSQL_Insert_ClientPreferences(typCP, typConnection) & vbNewLine
                 ElseIf bUpdate Then
-                    ' No cache entries are cleared here, so GetClientPref* calls keep returning
-                    ' the earlier values until their hour expires or ResetPref is called.
                     sSQL &= clsClientPreferences.GetSQL_Update_ClientPreferences(typCP, False, typConnection) & vbNewLine
                 End If
+
+                'Clear the cache for this pref
+                ResetPref(typConnection, typCP.FieldName)
             Next
 
             ' When nothing changed, the function returns False.
