@@ -17,6 +17,8 @@ Public Class clsCommodityFunction
             ' when [ChargableCommCode is not assigned check FlagField2 of DebtorCommodity. If COA offered then LatestcommodityID = Flagfield2
             Dim bLooping As Boolean = True
             Dim lLatestCommodityID As Long = lCommodityID
+            Dim lVisitedIDs As New System.Collections.Generic.List(Of Long)
+            lVisitedIDs.Add(lCommodityID)
             ' Passed ByRef, so a newly created instance goes back to the caller and can be reused
             ' on the next call.
             If typCommodityVar Is Nothing Then
@@ -30,7 +32,8 @@ Public Class clsCommodityFunction
                 Dim lFlagField2 As Long = CLng(Val(typCommodityVar.GetCommodity(lLatestCommodityID, ReturnTypes.FlagField2).ToString))
                 If lFlagField2 > 0 Then
                     bLooping = True
-                    If lLatestCommodityID = lFlagField2 Then bLooping = False
+                    If lLatestCommodityID = lFlagField2 OrElse lVisitedIDs.Contains(lFlagField2) Then bLooping = False
+                    lVisitedIDs.Add(lFlagField2)
                     lLatestCommodityID = lFlagField2
                 Else
                     bLooping = False
@@ -67,6 +70,7 @@ Public Class clsCommodityFunction
             Dim sCommCode As String = ""
             Dim typGetVariances As New cls_ConsignmentLineCommodityChargeDetail
             lChargeableCommodityID = GetChargeableCommodity(lCommodityID, sCommCode, typConnection, typCommodityVar).ChargeableCommodityID
+            If lChargeableCommodityID = 0 Then lChargeableCommodityID = lCommodityID
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
