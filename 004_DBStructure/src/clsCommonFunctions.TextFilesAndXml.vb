@@ -220,7 +220,7 @@ Partial Public Class clsCommonFunctions
 
             ' The page loop walks a 1-based start position, because Mid is 1-based. It stops at
             ' the end of the text or after iLimitNumberOfPages pages, where 0 means no limit.
-            While lStartPos > 0 AndAlso lStartPos < sTextToWrap.Length - 1 AndAlso (iLimitNumberOfPages = 0 OrElse lLoop < iLimitNumberOfPages)
+            While lStartPos > 0 AndAlso lStartPos <= sTextToWrap.Length AndAlso (iLimitNumberOfPages = 0 OrElse lLoop < iLimitNumberOfPages)
 
                 ' dHeightOffSet reduces the usable page height, leaving room for anything the
                 ' print format puts around the text.
@@ -240,10 +240,11 @@ Partial Public Class clsCommonFunctions
 
                 lLoop = lLoop + 1
             End While
+            psThePrintingSystem.Dispose()
 
             ' When a page limit cut the text short, iUpTo returns the 1-based position to resume
             ' from on the next call. Otherwise it is -1.
-            If iLimitNumberOfPages <> 0 AndAlso lStartPos < sTextToWrap.Length - 1 Then
+            If iLimitNumberOfPages <> 0 AndAlso lStartPos <= sTextToWrap.Length Then
                 iUpTo = lStartPos
             Else
                 iUpTo = -1
@@ -332,7 +333,7 @@ Partial Public Class clsCommonFunctions
             ' kept.
             Dim sResponse As String = CheckForUnprintable(sToEncode)
 
-            If sResponse = Nothing Then
+            If sResponse Is Nothing Then
                 Encoded = sToEncode
             Else
                 Encoded = sResponse
@@ -409,10 +410,11 @@ Partial Public Class clsCommonFunctions
             End If
 
             ' StreamWriter writes UTF-8 by default.
-            Dim sWrite As New System.IO.StreamWriter(sFilePath & sFileName)
+            Using sWrite As New System.IO.StreamWriter(sFilePath & sFileName)
 
-            sWrite.Write(sFileContents)
-            sWrite.Close()
+                sWrite.Write(sFileContents)
+                sWrite.Close()
+            End Using
 
             SaveFileToLocalDisk = True
 
