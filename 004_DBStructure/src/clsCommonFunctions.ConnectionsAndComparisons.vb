@@ -163,7 +163,7 @@ Partial Public Class clsCommonFunctions
 
             If objTypeA.IsValueType Then
                 If Not (objA.Equals(objB)) Then
-                    EqualBuildFailMessage(typConnection, lstUnEqualFields, objA.Name)
+                    EqualBuildFailMessage(typConnection, lstUnEqualFields, objTypeA.Name & "(name unknown)")
                     bOK = False
                 End If
                 Return bOK
@@ -313,7 +313,7 @@ Partial Public Class clsCommonFunctions
                     ' Both Nothing counts as equal. Only one Nothing counts as a difference.
                     If oA Is Nothing Or oB Is Nothing Then
                         If Not (oA Is Nothing And oB Is Nothing) Then
-                            EqualBuildFailMessage(typConnection, lstUnEqualFields, pB.Name)
+                            EqualBuildFailMessage(typConnection, lstUnEqualFields, infA.Name)
                             bOK = False
                         End If
                         Continue For
@@ -571,6 +571,11 @@ Partial Public Class clsCommonFunctions
             End If
 
             Dim piCount As PropertyInfo = objTypeA.GetProperty("Count")
+
+            If piCount Is Nothing AndAlso objTypeA.IsValueType Then
+                bEqual = objA.Equals(objB)
+                Return bEqual
+            End If
 
 
             Dim lCountA As Integer = CInt(piCount.GetValue(objA, Nothing))
