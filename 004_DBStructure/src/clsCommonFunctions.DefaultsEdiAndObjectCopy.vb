@@ -381,13 +381,15 @@ Partial Public Class clsCommonFunctions
             End If
 
             If ((eType And enumIPAddressType.IPv6) <> enumIPAddressType.SysPrefDefault) Then
-                If sIPAddress = "" Then
-                    ' The IPv6 part is the first entry in the host's address list, whatever its
-                    ' address family.
-                    sIPAddress = Dns.GetHostEntry(Dns.GetHostName()).AddressList(0).ToString()
+                ' The IPv6 part is the first InterNetworkV6 entry in the host's address list.
+                Dim ipV6Address As IPAddress = Dns.GetHostEntry(Dns.GetHostName()).AddressList.FirstOrDefault(Function(x) x.AddressFamily = Net.Sockets.AddressFamily.InterNetworkV6)
+                If ipV6Address Is Nothing Then
+                    ' The host has no IPv6 address, so nothing is added.
+                ElseIf sIPAddress = "" Then
+                    sIPAddress = ipV6Address.ToString()
                 Else
-                    ' When both are requested, the result is "IPv4 (first listed address)".
-                    sIPAddress += " (" + Dns.GetHostEntry(Dns.GetHostName()).AddressList(0).ToString() + ")"
+                    ' When both are requested, the result is "IPv4 (IPv6)".
+                    sIPAddress += " (" + ipV6Address.ToString() + ")"
                 End If
             End If
         Catch ex As Exception
@@ -405,13 +407,14 @@ Partial Public Class clsCommonFunctions
         Try
             Dim sSQL As String = ""
             sSQL = " UPDATE [Param] "
-            ' Unlike the increment below, this update matches on CODE alone, so every Param row
-            ' with that code gets the value.
+            ' Like the increment below, this update matches on CODE and the
+            ' UNIQUE_NUMBER_PLACE_HOLDER param type.
             sSQL &= " SET [NumField1] = " & lValueToSave
             sSQL &= " WHERE "
             sSQL &= " [CODE] "
             sSQL &= " = "
             sSQL &= typConnection.dbcConnector.Str2SQL(sParamCode)
+            sSQL &= " AND Param = 'UNIQUE_NUMBER_PLACE_HOLDER' "
 
             ' update the unique number. not using transactions as they cannot be used in this situation.
             UpdateUniqueNumberPlaceHolderParam = typConnection.dbcConnector.ExecSQL(sSQL)
@@ -515,7 +518,7 @@ Partial Public Class clsCommonFunctions
     '*  ADDITIONAL INFO/WARNINGS  :                                           *
     '**************************************************************************
     Public Shared Function GetTranslation(sSearch As String, typConnection As IConnectionVars) As String
-        Dim sReturnString As String = False
+        Dim sReturnString As String = String.Empty
         Try
             Dim sTranslation As String = typConnection.prmParameters.GetParamID("TRANSLATIONS", Enums.SearchParam_Types.Details, sSearch, SearchParam_SortByTypes.TranslatedValue)
             ' A missing translation falls back to the search text, so the caller always gets
