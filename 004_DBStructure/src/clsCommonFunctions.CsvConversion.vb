@@ -33,8 +33,9 @@ Partial Public Class clsCommonFunctions
             If Not System.IO.Directory.Exists(sTargetPath) Then System.IO.Directory.CreateDirectory(sTargetPath)
 
             ' File.Move throws when the target file exists, so an existing file with the new name
-            ' is deleted first. Passing the old name as sNewFileName just moves the file.
-            If System.IO.File.Exists(System.IO.Path.Combine(sTargetPath, sNewFileName)) Then System.IO.File.Delete(System.IO.Path.Combine(sTargetPath, sNewFileName))
+            ' is deleted first, provided the source exists and is a different file. Passing the old
+            ' name as sNewFileName just moves the file.
+            If System.IO.File.Exists(System.IO.Path.Combine(sTargetPath, sNewFileName)) AndAlso System.IO.File.Exists(System.IO.Path.Combine(sSourcePath, sOldFilename)) AndAlso Not String.Equals(System.IO.Path.GetFullPath(System.IO.Path.Combine(sSourcePath, sOldFilename)), System.IO.Path.GetFullPath(System.IO.Path.Combine(sTargetPath, sNewFileName)), StringComparison.OrdinalIgnoreCase) Then System.IO.File.Delete(System.IO.Path.Combine(sTargetPath, sNewFileName))
 
             System.IO.File.Move(System.IO.Path.Combine(sSourcePath, sOldFilename), System.IO.Path.Combine(sTargetPath, sNewFileName))
 
@@ -330,13 +331,13 @@ Partial Public Class clsCommonFunctions
             ' Descriptions are never included in the attachment.
             Dim sContent As String = ConvertListToCSV(Of T)(sSeparator, ieObjects, typConnection, bExportHeader, False)
 
-            ' Encoding.ASCII turns every character outside ASCII, such as umlauts, into "?".
-            Dim data As Byte() = System.Text.Encoding.ASCII.GetBytes(sContent)
+            ' Encoding.UTF8 keeps characters outside ASCII, such as umlauts.
+            Dim data As Byte() = System.Text.Encoding.UTF8.GetBytes(sContent)
 
             ' The stream is not disposed here because the attachment reads from it when it is
             ' sent.
             Dim stream As New System.IO.MemoryStream(data)
-            ConvertListToCSVAttachment = New Attachment(stream, New System.Net.Mime.ContentType("text/csv")) With {.Name = sFileName}
+            ConvertListToCSVAttachment = New Attachment(stream, New System.Net.Mime.ContentType("text/csv") With {.CharSet = "utf-8"}) With {.Name = sFileName}
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
             Return Nothing
@@ -493,7 +494,7 @@ Partial Public Class clsCommonFunctions
                             Case "Decimal"
                                 pr.SetValue(parm, gcmlFunction.GetValue(dr(dc.ColumnName).ToString, 6))
                             Case "Double", "Single"
-                                pr.SetValue(parm, Convert.ToDouble(gcmlFunction.GetValue(dr(dc.ColumnName).ToString, 6)))
+                                pr.SetValue(parm, Convert.ChangeType(gcmlFunction.GetValue(dr(dc.ColumnName).ToString, 6), pr.PropertyType))
                             Case "DateTime"
                                 Dim dtParse As Date = Nothing
                                 ' Parsed with the current culture. A value that cannot be parsed
