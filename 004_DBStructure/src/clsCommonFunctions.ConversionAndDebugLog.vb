@@ -45,8 +45,8 @@ Partial Public Class clsCommonFunctions
 		Dim email_attachment As System.Net.Mail.Attachment = Nothing
 
 		Try
-			' The CSV therefore holds all rows of dv.Table, not only the rows visible through the
-			' view. Nothing is returned on failure.
+			' The CSV therefore holds only the rows visible through the view, in the view's
+			' order. Nothing is returned on failure.
 			Dim lstNew As List(Of T) = ConvertDataViewToList(Of T)(dv, typConnection)
 			email_attachment = ConvertListToCSVAttachment(Of T)(sSeparator, lstNew, typConnection, bExportHeader, sFileName)
 
@@ -66,9 +66,9 @@ Partial Public Class clsCommonFunctions
 	Public Shared Function ConvertDataViewToList(Of T)(ByVal dv As DataView, typConnection As LANTAVIA.Interfaces.IConnectionVars) As List(Of T)
 		Dim data As New List(Of T)
 		Try
-			' This uses the view's underlying table, so the view's RowFilter and Sort are ignored.
-			' Every table row is returned in table order.
-			data = ConvertDataTableToList(Of T)(dv.Table, typConnection)
+			' This uses a copy of the view's rows, so the view's RowFilter and Sort are honoured.
+			' Only visible rows are returned, in view order.
+			data = ConvertDataTableToList(Of T)(dv.ToTable(), typConnection)
 		Catch ex As Exception
 			typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
 		End Try
@@ -194,7 +194,7 @@ Partial Public Class clsCommonFunctions
 												 MsgBoxStyle.Critical)
 
 		Catch ioEX As IOException
-			bIOException = False
+			bIOException = True
 			bMergeSucess = False
 			typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name,
 												 GetDetailedErrorException(ioEX.Message, sFile1, sFile2, sResultantFile, typConnection),
