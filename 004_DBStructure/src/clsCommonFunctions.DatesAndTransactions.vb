@@ -24,8 +24,8 @@ Partial Public Class clsCommonFunctions
                 dtp2 = dtp2.AddSeconds(-1 * dtp2.Second)
             End If
             ' DateDiff returns dtp2 minus dtp1 in the given interval, so the result is True when
-            ' dtp2 falls before dtp1.
-            If DateDiff(dTest, dtp1, dtp2) < 0 Then bResult = True
+            ' dtp1 falls before dtp2.
+            If DateDiff(dTest, dtp1, dtp2) > 0 Then bResult = True
         Catch ex As Exception
             Call typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try
@@ -123,11 +123,11 @@ Partial Public Class clsCommonFunctions
                 End While
             End If
 
-            ' A date found unavailable moves only one further day, and that day is not re-checked
-            ' for a weekend or for being unavailable.
-            If clsUnavailableDates.Get_UnavailableDateCount(dteNewDateTime, e_UnavailableDateType.AllDefinedUnavailableDates, 0, 0, 0, 0, typConnection) <> 0 Then
+            ' A date found unavailable moves on one day at a time, and each further day is
+            ' re-checked for a weekend and for being unavailable.
+            While clsUnavailableDates.Get_UnavailableDateCount(dteNewDateTime, e_UnavailableDateType.AllDefinedUnavailableDates, 0, 0, 0, 0, typConnection) <> 0 OrElse (bExcludeWeekends AndAlso (dteNewDateTime.DayOfWeek = DayOfWeek.Saturday Or dteNewDateTime.DayOfWeek = DayOfWeek.Sunday))
                 dteNewDateTime = dteNewDateTime.AddDays(iDayPlus)
-            End If
+            End While
         Next
 
         Return dteNewDateTime
