@@ -45,10 +45,12 @@ Partial Public Class clsCommonFunctions
 
 
                 ' Matching is on the simple type name only. A derived class with another name
-                ' falls to Case Else and only has its TabStop changed. These three names are cast
-                ' to TextBox, so each must derive from it.
-                Case "TextBox", "AdvancedTextBox", "StdTextBox"
+                ' falls to Case Else and only has its TabStop changed. These names are cast to
+                ' TextBox or AdvancedTextBox, so each must derive from TextBox.
+                Case "TextBox", "StdTextBox"
                     ChangeReadonlyTextbox(DirectCast(cControl, TextBox), bMakeReadonly, typConnection)
+                Case "AdvancedTextBox"
+                    ChangeReadonlyAdvTextbox(DirectCast(cControl, AdvancedTextBox.AdvancedTextBox), bMakeReadonly, typConnection)
                 Case "Button"
                     Select Case cControl.Name
                         ' Controls with these names keep their current Enabled state in both
