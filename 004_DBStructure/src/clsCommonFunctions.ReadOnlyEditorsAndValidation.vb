@@ -380,7 +380,7 @@ Partial Public Class clsCommonFunctions
                 Return False
             End If
 
-            If (iTestType = eValStdText.MustEmpty Or iTestType = eValStdText.EnhancedInvalid) AndAlso txtValidCtl.Text.Trim <> "" Then
+            If iTestType = eValStdText.MustEmpty AndAlso txtValidCtl.Text.Trim <> "" Then
                 typConnection.chlHandler.MLMsg_Handler("stdNotEmptyInvalid", MsgBoxStyle.Exclamation, {sLblText})
                 SetControlFocus(txtValidCtl, typConnection)
                 Return False
