@@ -19,7 +19,7 @@ Partial Public Class clsCommonFunctions
                 ' value, so "01" selects the item whose hidden value is "1". The first match wins.
                 ' With no match the current selection is left as it is.
                 If oEntry.HiddenValue = sHiddenValue _
-                OrElse (IsNumeric(sHiddenValue) AndAlso Val(oEntry.HiddenValue) = Val(sHiddenValue)) _
+                OrElse (IsNumeric(sHiddenValue) AndAlso IsNumeric(oEntry.HiddenValue) AndAlso Val(oEntry.HiddenValue) = Val(sHiddenValue)) _
                 Then
                     cmbCombo.SelectedItem = oEntry
                     Exit For
@@ -396,7 +396,7 @@ Partial Public Class clsCommonFunctions
             If Math.Round(decOrigNumber, 3) < decOrigNumber Then
                 RoundNumberUp = Math.Round(decOrigNumber + 0.0005, 3)
             Else
-                RoundNumberUp = decOrigNumber
+                RoundNumberUp = Math.Round(decOrigNumber, 3)
             End If
 
         Catch ex As Exception
