@@ -451,28 +451,35 @@ Partial Public Class clsCommonFunctions
                 _sLastUpdatedTooltip = typConnection.chlHandler.GetMLMessage("LastUpdated_Tooltip")
             End If
 
-            ' The query depends on the web flags. Neither flag reads [USER] only. Entered-by web
-            ' with updated-by not web unions [USER] and [WebUser]. Both flags read [WebUser] only.
-            If Not bLastUserIsWebUser Then
+            ' The query depends on the web flags. Internal users are read from [USER] and web
+            ' users from [WebUser]. When both tables are needed the two results are unioned.
+            If Not bLastUserIsWebUser OrElse Not bEnteredIsWebUser Then
                 'Get User Names for entered, last updated, authorised, uploaded if not done already
-                sSQL = "SELECT ID, Username, Name from [USER] Where ID IN ("
+                sSQL = "SELECT ID, Username, Name, 0 AS IsWeb from [USER] Where ID IN ("
                 If Not bEnteredIsWebUser Then
-                    sSQL = sSQL & lEnteredByID & ", "
+                    sSQL = sSQL & lEnteredByID
+                    If Not bLastUserIsWebUser Then sSQL += ", "
                 End If
-                sSQL = sSQL & lUpdatedByID
+                If Not bLastUserIsWebUser Then
+                    sSQL = sSQL & lUpdatedByID
+                End If
                 sSQL += " ) "
 
             End If
 
-            If bEnteredIsWebUser Then
-                If Not bLastUserIsWebUser Then
+            If bEnteredIsWebUser OrElse bLastUserIsWebUser Then
+                If sSQL <> String.Empty Then
                     sSQL += "UNION ALL "
                 End If
                 ' DisplayName is aliased as Name so that one column name serves rows from either
                 ' table in the filters below.
-                sSQL = sSQL & "SELECT ID, Username, DisplayName AS Name from [WebUser] Where ID IN(" & lEnteredByID
+                sSQL = sSQL & "SELECT ID, Username, DisplayName AS Name, 1 AS IsWeb from [WebUser] Where ID IN("
+                If bEnteredIsWebUser Then
+                    sSQL = sSQL & lEnteredByID
+                    If bLastUserIsWebUser Then sSQL += ", "
+                End If
                 If bLastUserIsWebUser Then
-                    sSQL = sSQL & ", " & lUpdatedByID
+                    sSQL = sSQL & lUpdatedByID
                 End If
                 sSQL += ")"
             End If
@@ -484,7 +491,7 @@ Partial Public Class clsCommonFunctions
 
                 ' One view holds both users, so the filter is reset before each lookup. The same
                 ' view answers both when the entered and updated IDs are equal.
-                dvData.RowFilter = "ID = " & lEnteredByID
+                dvData.RowFilter = "ID = " & lEnteredByID & " AND IsWeb = " & If(bEnteredIsWebUser, 1, 0)
                 If dvData.Count > 0 Then
                     sEnteredBy = dvData(0).Item("Name").ToString
                     If sEnteredBy.Trim = "" Then sEnteredBy = dvData(0).Item("Username").ToString
@@ -495,7 +502,7 @@ Partial Public Class clsCommonFunctions
                     End If
                 End If
 
-                dvData.RowFilter = "ID = " & lUpdatedByID
+                dvData.RowFilter = "ID = " & lUpdatedByID & " AND IsWeb = " & If(bLastUserIsWebUser, 1, 0)
                 If dvData.Count > 0 Then
                     sUpdatedBy = dvData(0).Item("Name").ToString
                     If sUpdatedBy.Trim = "" Then sUpdatedBy = dvData(0).Item("Username").ToString
