@@ -100,10 +100,10 @@ Partial Public Class clsCommonFunctions
          ' whose table belongs to a DataSet, or the cast fails and only the error handler runs.
          iChildLookupIndex = CType(grdGrid.DataSource, DataView).Table.DataSet.Relations.IndexOf(sRelationName)
 
-         gdvMaster.FocusedRowHandle = gdvMaster.GetRowHandle(iMainViewRow)
+         gdvMaster.FocusedRowHandle = iMainViewRow
          ' The master row is expanded before GetDetailView because the grid only creates a detail
          ' view for an expanded row; while collapsed it returns Nothing.
-         gdvMaster.ExpandMasterRow(gdvMaster.GetRowHandle(iMainViewRow))
+         gdvMaster.ExpandMasterRow(iMainViewRow)
 
          gdvChild = gdvMaster.GetDetailView(iMainViewRow, iChildLookupIndex)
          If Not gdvChild Is Nothing Then
@@ -352,6 +352,9 @@ Partial Public Class clsCommonFunctions
          If iLeftColumnIndex > -1 Then
             gdvGridView.Columns(sColumnName).VisibleIndex = gdvGridView.Columns(iLeftColumnIndex).VisibleIndex + 1
          End If
+
+         'make sure column is wide enough
+         If gdvGridView.Columns(sColumnName).Width < iWidth Then gdvGridView.Columns(sColumnName).Width = iWidth
 
       Catch ex As Exception
          typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
