@@ -142,7 +142,8 @@ Partial Public Class clsCommonFunctions
         Try
             Dim sizMeasuredSize As New SizeF
             Dim fntArialFont As Font
-            Dim g As DevExpress.XtraPrinting.BrickGraphics = (New DevExpress.XtraPrinting.PrintingSystem).Graph
+            Dim psPrinting As New DevExpress.XtraPrinting.PrintingSystem
+            Dim g As DevExpress.XtraPrinting.BrickGraphics = psPrinting.Graph
 
             g.PageUnit = DevExpress.Drawing.DXGraphicsUnit.Millimeter
             fntArialFont = New Font("Arial", iFontSize, FontStyle.Regular)
@@ -180,6 +181,9 @@ Partial Public Class clsCommonFunctions
             Else
                 iLineHeight = iOrigLineHeight
             End If
+
+            fntArialFont.Dispose()
+            psPrinting.Dispose()
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
@@ -382,7 +386,6 @@ Partial Public Class clsCommonFunctions
                 fnFont.Dispose()
             End If
 
-            g.Dispose()
             br.Dispose()
             sf.Dispose()
         Catch ex As Exception
@@ -418,7 +421,6 @@ Partial Public Class clsCommonFunctions
                 fnFont.Dispose()
             End If
 
-            g.Dispose()
             br.Dispose()
             sf.Dispose()
         Catch ex As Exception
@@ -458,7 +460,6 @@ Partial Public Class clsCommonFunctions
                 fnFont.Dispose()
             End If
 
-            g.Dispose()
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
@@ -486,6 +487,7 @@ Partial Public Class clsCommonFunctions
                 fnFont = New Font(sendingTabControl.Font, FontStyle.Bold)
                 br = New SolidBrush(clSelectedBack)
                 g.FillRectangle(br, e.Bounds)
+                br.Dispose()
                 br = New SolidBrush(clSelectedText)
                 g.DrawString(sTabName, fnFont, br, r, sf)
                 br.Dispose()
@@ -494,13 +496,13 @@ Partial Public Class clsCommonFunctions
                 fnFont = New Font(sendingTabControl.Font, FontStyle.Bold)
                 br = New SolidBrush(clUnselectedBack)
                 g.FillRectangle(br, e.Bounds)
+                br.Dispose()
                 br = New SolidBrush(clUnselectedText)
                 g.DrawString(sTabName, fnFont, br, r, sf)
                 br.Dispose()
                 fnFont.Dispose()
             End If
 
-            g.Dispose()
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
@@ -515,7 +517,8 @@ Partial Public Class clsCommonFunctions
             Dim printer As System.Management.ManagementObject
             Dim sPrinterName As String
 
-            For Each printer In wmiPrinters.Get()
+            Dim colPrinters As System.Management.ManagementObjectCollection = wmiPrinters.Get()
+            For Each printer In colPrinters
                 sPrinterName = printer("Name")
 
                 ' Printers reported as working offline are left out. The flag is compared as
@@ -525,7 +528,10 @@ Partial Public Class clsCommonFunctions
                 Else
                     sPrinterList.Add(sPrinterName)
                 End If
+                printer.Dispose()
             Next
+            colPrinters.Dispose()
+            wmiPrinters.Dispose()
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
