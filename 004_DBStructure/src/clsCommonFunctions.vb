@@ -240,7 +240,11 @@ Partial Public Class clsCommonFunctions
 
             ' The late-bound VB "=" converts values of different types before comparing them. Any
             ' exception is reported and gives False.
-            bIdentical = dtrRow1.Item(sColumn1) = dtrRow2.Item(sColumn2)
+            If IsDBNull(dtrRow1.Item(sColumn1)) OrElse IsDBNull(dtrRow2.Item(sColumn2)) Then
+                bIdentical = IsDBNull(dtrRow1.Item(sColumn1)) AndAlso IsDBNull(dtrRow2.Item(sColumn2))
+            Else
+                bIdentical = dtrRow1.Item(sColumn1) = dtrRow2.Item(sColumn2)
+            End If
 
         Catch ex As Exception
 
