@@ -57,7 +57,7 @@ Public Class clsConnectSource
 	Function RefreshTrolleyData(ByVal lstTrolleys As List(Of cls_WMS_Trolley)) As List(Of cls_ConnectSourceTrolleyInfo)
 		Dim lsttypConnectSourceTrolleyInfo As New List(Of cls_ConnectSourceTrolleyInfo)
 		Try
-			Dim typConnectSourceAuthenticationInfo As cls_ConnectSourceAuthenticationInfo = AuthenticateConnection().Result()
+			Dim typConnectSourceAuthenticationInfo As cls_ConnectSourceAuthenticationInfo = Task.Run(Function() AuthenticateConnection()).Result()
 			Dim AccessToken As String = typConnectSourceAuthenticationInfo.access_token
 
 		Catch ex As Exception
