@@ -432,7 +432,11 @@ Partial Public Class clsConsignment
             frmLANTAVIAForms.Criteria("ConsignmentID") = lConsignmentID
             frmLANTAVIAForms.SetLegacyArguments(lConsignmentID)
             frmLANTAVIAForms.Print()
-            frmLANTAVIAForms.Dispose()
+            If frmLANTAVIAForms.ReportDestination <> enumLANTAVIAFormsOutputDestination.Preview Then
+                'Do not dispose if we are showing the preview form
+                'The Preview form will dispose itself
+                frmLANTAVIAForms.Dispose()
+            End If
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, ex, vbCritical)
         End Try
@@ -540,13 +544,18 @@ Partial Public Class clsConsignment
                         ' against printers installed on this machine. If the name is empty or
                         ' not installed, the new default PrinterSettings are used, which
                         ' target the system default printer.
-                        Dim searcher As New ManagementObjectSearcher("Select * from Win32_Printer")
-                        For Each printer As ManagementObject In searcher.Get()
-                            If printer("name").ToString.ToLower = sPrinterName.ToLower Then
-                                bFound = True
-                                Exit For
-                            End If
-                        Next
+                        Using searcher As New ManagementObjectSearcher("Select * from Win32_Printer")
+                            Using printers As ManagementObjectCollection = searcher.Get()
+                                For Each printer As ManagementObject In printers
+                                    Using printer
+                                        If printer("name").ToString.ToLower = sPrinterName.ToLower Then
+                                            bFound = True
+                                            Exit For
+                                        End If
+                                    End Using
+                                Next
+                            End Using
+                        End Using
                     End If
                     If bFound Then
                         pstSettings = New Drawing.Printing.PrinterSettings
