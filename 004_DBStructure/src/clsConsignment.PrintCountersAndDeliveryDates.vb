@@ -94,9 +94,8 @@ Partial Public Class clsConsignment
                 dataSetCopies = typConnection.prmParameters.GetParamDataset("CONSIGNMENT_COPIES", True, True)
                 If typConnection.dbcConnector.DatasetIsEmpty(dataSetCopies) = TrueFalseErrorType.Err_Occured Then
                     typConnection.chlHandler.Err_Handler(MethodInfo.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException(), vbCritical)
-                    ' Exit Function returns the function's own return value, which is still
-                    ' Nothing here. On this path callers get Nothing rather than the empty list.
-                    Exit Function
+                    ' On this path callers get the empty list.
+                    Return lstConsignmentCopies
                 End If
 
                 'Loop through
