@@ -83,7 +83,7 @@ Partial Public Class clsConsignment : Implements iGetDetails
           End If
         End If
         ' An empty batch is never sent to the server.
-        If sNewConsignmentLineSQL <> "" Then bIsOK = typConnection.dbcConnector.ExecSQL(sNewConsignmentLineSQL)
+        If sNewConsignmentLineSQL <> "" Then bIsOK = typConnection.dbcConnector.ExecSQL(sNewConsignmentLineSQL) Else bIsOK = True
 
         If bIsOK = False Then typConnection.chlHandler.Err_Handler(Reflection.MethodInfo.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
 
