@@ -49,6 +49,7 @@ Partial Public Class clsConsignment
                                          Optional bConsolidatedParent As Boolean = False,
                                          Optional ByVal sOverridePrefix As String = "",
                                          Optional ByVal iRetryNumber As Integer = 0) As Boolean
+        Dim bCommitted As Boolean = False
         Try
             Dim bIsOK As Boolean
             Dim sSQLQuery As String = ""
@@ -93,9 +94,7 @@ Partial Public Class clsConsignment
                 ' Save Address.
                 If bIsOK Then
                     .ReceiverAddressID = clsAddress.SaveAddress(.ReceiverAddress, typConnection)
-                    If .ReceiverAddressID > -1 Then
-                        bIsOK = True
-                    End If
+                    bIsOK = (.ReceiverAddressID > -1)
                 End If
 
                 If bIsOK Then
@@ -217,7 +216,7 @@ Partial Public Class clsConsignment
                         ' The number is read back from the database because the generated
                         ' value exists only on the server.
                         .Consignment_Number = clsConsignment.GetConsignmentNo(.ID, typConnection)
-                        If typConsignment._DefaultReference Then
+                        If typConsignment._DefaultReference And .Consignment_Reference.Trim = "" Then
                             .Consignment_Reference = typConsignment.Consignment_Number
                         End If
                     End If
@@ -319,6 +318,7 @@ Partial Public Class clsConsignment
                 ' open, and the caller must roll it back.
                 If Not bUseTransaction Then
                     If bIsOK Then bIsOK = typConnection.dbcConnector.CommitTransaction()
+                    bCommitted = bIsOK
 
                     If Not bIsOK Then
                         typConnection.dbcConnector.RollbackTransaction()
@@ -387,14 +387,14 @@ Partial Public Class clsConsignment
 
             Return bIsOK
         Catch excError As Exception
-            ' This rolls back only a transaction this method began. A caller-owned transaction
-            ' is left for the caller.
-            If Not bUseTransaction Then
+            ' This rolls back only a transaction this method began and has not committed. A
+            ' caller-owned transaction is left for the caller.
+            If Not bUseTransaction AndAlso Not bCommitted Then
                 typConnection.dbcConnector.RollbackTransaction()
             End If
 
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, excError, MsgBoxStyle.Critical)
-            Return False
+            Return bCommitted
         End Try
     End Function
 
@@ -553,14 +553,17 @@ Partial Public Class clsConsignment
             sqlCmd.Parameters.Add("@UserID", SqlDbType.BigInt).Value = typConnection.chlHandler.UserID
             sqlCmd.Parameters.Add("@SMSLogID", SqlDbType.BigInt).Direction = ParameterDirection.Output
             sqlConnection.Open()
+            Try
+                sqlCmd.ExecuteNonQuery()
 
-            sqlCmd.ExecuteNonQuery()
-
-            ' The output value is read only after ExecuteNonQuery, and that call is what fills
-            ' it.
-            Dim SMSLogID As Object = sqlCmd.Parameters("@SMSLogID").Value
-            sqlConnection.Close()
-            bOK = SMSLogID > 0
+                ' The output value is read only after ExecuteNonQuery, and that call is what fills
+                ' it.
+                Dim SMSLogID As Object = sqlCmd.Parameters("@SMSLogID").Value
+                bOK = SMSLogID > 0
+            Finally
+                sqlConnection.Close()
+                sqlCmd.Dispose()
+            End Try
 
         Catch excError As Exception
 
