@@ -263,9 +263,9 @@ Partial Public Class clsConsignment : Implements AdvancedTextBox.iGetDetails
                     tmpConsign.HasExceptionsFlag = dtrRow.Item("HasExceptionsFlag")
                     tmpConsign.LabelImageFilename = dtrRow.Item("LabelImageFilename").ToString()
                     tmpConsign.ExternalCommodityID = dtrRow.Item("ExternalCommodityID")
-                    ' Assigned without ToString, unlike the other text columns, so a NULL here is
-                    ' not turned into an empty string.
-                    tmpConsign.BookingReference = dtrRow.Item("BookingReference")
+                    ' Goes through ToString like the other text columns, so a NULL here is
+                    ' turned into an empty string.
+                    tmpConsign.BookingReference = dtrRow.Item("BookingReference").ToString()
 
                     ' keep original values
                     tmpConsign._OrigAutoPickup = tmpConsign.AutoPickup
