@@ -325,9 +325,12 @@ Partial Public Class clsConsignment
                 typConsignment._ToDepotCode = typReceiverArea._DepotCode
                 typConsignment._ToDepotDesc = typReceiverArea._DepotName
             Else
-                typConsignment.DeliveryDepotID = 0
-                typConsignment._ToDepotCode = ""
-                typConsignment._ToDepotDesc = ""
+                'Need to at least Validate the Depot
+                If Not (clsPickupDeliveryArea.IsDepotValidForArea(typConsignment.DeliveryDepotID, typReceiverArea.ID, typConnection)) Then
+                    typConsignment.DeliveryDepotID = 0
+                    typConsignment._ToDepotCode = ""
+                    typConsignment._ToDepotDesc = ""
+                End If
             End If
             If typConsignment.SenderAreaID > 0 Then
                 ' Prefers a sender-area depot equal to the delivery depot, so both ends can use
