@@ -124,7 +124,7 @@ Partial Public Class clsConsignment
     ''' </summary>
     Public Shared Function GetConsignmentSubcontractorConsignmentLabelPrintFormID _
         (lConsignmentID As Long, typConnection As IConnectionVars, ByRef lBarcodeFormat As Long,
-         Optional ByRef sLabelPrinterName As String = "", Optional bDoNotPrintLabels As Boolean = False) As Long
+         Optional ByRef sLabelPrinterName As String = "", Optional ByRef bDoNotPrintLabels As Boolean = False) As Long
 
         Dim lPrintFormID As Long = 0
 
