@@ -94,7 +94,7 @@ Public Class clsConsignmentBarcode
                     Dim sC2 As String = "8008"
 
                     'Date time field
-                    Dim sDateTime As String = Format(Now(), "yyMMddhhmmss")
+                    Dim sDateTime As String = Format(Now(), "yyMMddHHmmss")
 
                     ' AUSPOST BARCODE
 
@@ -206,14 +206,14 @@ Public Class clsConsignmentBarcode
 
                     sbBarcode.Append(sbResult.ToString.PadRight(32))
                     sbBarcode.Append(sFirstLabel.PadRight(2))
-                    sbBarcode.Append(ReplaceNonAlphaNumericChars(typConsignment.ReceiverName.ToUpper, typConnection).PadRight(40))
+                    sbBarcode.Append(Left(ReplaceNonAlphaNumericChars(typConsignment.ReceiverName.ToUpper, typConnection), 40).PadRight(40))
 
                     Dim sAddress() As String = GetIPECAddressLines(typConsignment.ReceiverAddress.Address, typConnection)
 
-                    sbBarcode.Append(sAddress(0).PadRight(30))
-                    sbBarcode.Append(sAddress(1).PadRight(30))
+                    sbBarcode.Append(Left(sAddress(0), 30).PadRight(30))
+                    sbBarcode.Append(Left(sAddress(1), 30).PadRight(30))
 
-                    sbBarcode.Append(typConsignment.ReceiverAddress.Suburb.ToUpper.PadRight(30))
+                    sbBarcode.Append(Left(typConsignment.ReceiverAddress.Suburb.ToUpper, 30).PadRight(30))
                     sbBarcode.Append(typConsignment.ReceiverAddress.Postcode.PadRight(6))
                     ' The account number comes from the charge-account parameter chosen by the
                     ' customer order's SubcontractorCalcAccountID.
