@@ -175,7 +175,7 @@ Public Class clsConsignmentContainer
 
                     ' UPDATE all related extra charge lines for containers new
                     For Each typExtraCharge As cls_TMS_ConsignmentExtraCharges In typConsignment.ExtraChargeLines
-                        If typExtraCharge.ConsignmentContainerID = lOrigConsignmentContainerID AndAlso lOrigConsignmentContainerID > 0 Then
+                        If bCompletion AndAlso typExtraCharge.ConsignmentContainerID = lOrigConsignmentContainerID AndAlso lOrigConsignmentContainerID < 0 Then
                             typExtraCharge.ConsignmentContainerID = typLine.ID
                             strSQLcmd = clsConsignmentExtraCharge.GetSQL_Update_TMS_ConsignmentExtraCharges(typExtraCharge, typConnection)
                             bCompletion = typConnection.dbcConnector.ExecTransaction(strSQLcmd)
