@@ -67,8 +67,13 @@ Public Class clsConsignmentCostUpload
 	Public Shared Function SaveTMS_ConsignmentCostUploads(ByVal lstConsignmentCostUploads As List(Of cls_TMS_ConsignmentCostUpload), ByVal typConnection As IConnectionVars) As Boolean
 		Dim bSuccess As Boolean
 		Dim strSQL As String
+		Dim lstNegated As New List(Of cls_TMS_ConsignmentCostUpload)
 		Try
 			bSuccess = typConnection.dbcConnector.BeginTransaction
+			If Not bSuccess Then
+				typConnection.chlHandler.Err_Handler(Reflection.MethodInfo.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+				Return False
+			End If
 			For Each ConsignmentCostUpload As cls_TMS_ConsignmentCostUpload In lstConsignmentCostUploads
 				' Only a stored record (ID > 0) flagged Reversed = 1 is updated. Every other item
 				' is inserted as a new row with Reversed forced to 0, including one with an ID
@@ -78,6 +83,7 @@ Public Class clsConsignmentCostUpload
 					' below. Example: 150 becomes -150, so the row stores -150 and both totals
 					' drop by 150.
 					ConsignmentCostUpload.Charges = ConsignmentCostUpload.Charges * -1
+					lstNegated.Add(ConsignmentCostUpload)
 					ConsignmentCostUpload.Reversed = 1
 					strSQL = GetSQL_Update_TMS_ConsignmentCostUpload(ConsignmentCostUpload, typConnection)
 				Else
@@ -91,7 +97,7 @@ Public Class clsConsignmentCostUpload
 				' Both UPDATE statements go in one batch, so the forwarding cost and the
 				' consignment total change together or not at all.
 				strSQL = "UPDATE TMS_ConsignmentCost "
-				strSQL &= "SET ImportOnForwardCost = ImportOnForwardCost + " & ConsignmentCostUpload.Charges
+				strSQL &= "SET ImportOnForwardCost = ImportOnForwardCost + " & ConsignmentCostUpload.Charges.ToString(System.Globalization.CultureInfo.InvariantCulture)
 				strSQL &= ", Forwarding_OnforwarderID = " & ConsignmentCostUpload._SubcontractorID
 				strSQL &= ", Forwarding_OnforwardingReference = " & typConnection.dbcConnector.Str2SQL(ConsignmentCostUpload.InvoiceNo)
 				strSQL &= " FROM TMS_ConsignmentCost "
@@ -99,7 +105,7 @@ Public Class clsConsignmentCostUpload
 
 				strSQL &= " UPDATE TMS_Consignment"
 				strSQL &= " SET LastUpdated = GetDate()"
-				strSQL &= ", TotalCost = TotalCost + " & ConsignmentCostUpload.Charges
+				strSQL &= ", TotalCost = TotalCost + " & ConsignmentCostUpload.Charges.ToString(System.Globalization.CultureInfo.InvariantCulture)
 				strSQL &= " WHERE ID = " & ConsignmentCostUpload._ConsignmentID
 
 				bSuccess = typConnection.dbcConnector.ExecTransaction(strSQL)
@@ -114,11 +120,17 @@ Public Class clsConsignmentCostUpload
 			End If
 			If Not bSuccess Then
 				typConnection.dbcConnector.RollbackTransaction()
+				For Each typNegated As cls_TMS_ConsignmentCostUpload In lstNegated
+					typNegated.Charges = typNegated.Charges * -1
+				Next
 				typConnection.chlHandler.Err_Handler(Reflection.MethodInfo.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
 			End If
 			Return bSuccess
 		Catch ex As Exception
 			typConnection.dbcConnector.RollbackTransaction()
+			For Each typNegated As cls_TMS_ConsignmentCostUpload In lstNegated
+				typNegated.Charges = typNegated.Charges * -1
+			Next
 			typConnection.chlHandler.Err_Handler(Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
 			Return False
 		End Try
@@ -144,7 +156,7 @@ Public Class clsConsignmentCostUpload
 				strSQL &= " ( "
 				strSQL &= "  " & typConnection.dbcConnector.Str2SQL(.SubcontractorCode)
 				strSQL &= ", " & typConnection.dbcConnector.Str2SQL(.InvoiceNo)
-				strSQL &= ", " & .Charges
+				strSQL &= ", " & .Charges.ToString(System.Globalization.CultureInfo.InvariantCulture)
 				strSQL &= ", GetDate() "
 				strSQL &= ", " & typConnection.dbcConnector.Str2SQL(.ConsignmentNo)
 				strSQL &= ", " & .Reversed
@@ -167,7 +179,7 @@ Public Class clsConsignmentCostUpload
 				strSQL &= " SET "
 				strSQL &= " [SubcontractorCode] = " & typConnection.dbcConnector.Str2SQL(.SubcontractorCode)
 				strSQL &= ", [InvoiceNo] = " & typConnection.dbcConnector.Str2SQL(.InvoiceNo)
-				strSQL &= ", [Charges] = " & .Charges
+				strSQL &= ", [Charges] = " & .Charges.ToString(System.Globalization.CultureInfo.InvariantCulture)
 				' An update also resets UploadDateTime to the server time. A reversal therefore
 				' carries the time it was reversed.
 				strSQL &= ", [UploadDateTime] = GetDate() "
