@@ -302,6 +302,7 @@ Public Class clsConsignmentDeliveryRun
         Catch ex As Exception
             'Write the error to the log and display to the user
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, ex, vbCritical)
+            Return New LANTAVIA.Entities.cls_TMS_ConsignmentDeliveryRun
         End Try
 
     End Function
