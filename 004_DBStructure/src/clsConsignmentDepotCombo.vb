@@ -80,7 +80,7 @@ Public Class clsConsignmentDepotCombo
         Public Overloads Function CompareTo(ByVal obj As Object) As Integer Implements IComparable.CompareTo
             Try
                 If obj Is Nothing Then Return 1
-                Return Comparer.Default.Compare(Me, CType(obj, DepotItem))
+                Return String.Compare(Me.DepotDesc, CType(obj, DepotItem).DepotDesc)
             Catch ex As Exception
                 _typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
                 Return 1
@@ -89,7 +89,7 @@ Public Class clsConsignmentDepotCombo
 
         Public Overloads Function Equals(ByVal other As DepotItem) As Boolean Implements IEquatable(Of DepotItem).Equals
             If other Is Nothing Then
-                Return True
+                Return False
             Else
                 Return Object.Equals(Me, other)
             End If
