@@ -42,7 +42,7 @@ Public Class clsConsignmentEmail
                 'Send the Consignment email
                 Using objEmailLog As New clsEmailLog.Consignment(typConnection)
                     ' If EmailConsignment reports failure, no message is shown, and the function
-                    ' still returns True below.
+                    ' returns False.
                     If (objEmailLog.EmailConsignment(.ID, LANTAVIA.Enums.EnumConsignmentEmailType.eAcknowledgement, .Consignment_Number, False)) Then
                         ' A single address is named in the message. With several addresses, a
                         ' general message is shown instead.
@@ -51,12 +51,14 @@ Public Class clsConsignmentEmail
                         Else
                             typConnection.chlHandler.MLMsg_Handler("frmInvoiceListing_6", vbOKOnly + vbApplicationModal)
                         End If
+                    Else
+                        Return False
                     End If
 
                 End Using
             End With
 
-            ' This is reached whatever the outcome of the send. Only an exception, or one of the
+            ' This is reached only when the send did not report failure. Only an exception, or one of the
             ' early exits above, leaves the result False.
             bReturnValue = True
         Catch ex As Exception
