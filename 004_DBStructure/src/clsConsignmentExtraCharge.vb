@@ -392,12 +392,12 @@ Public Class clsConsignmentExtraCharge
                 sSQL &= ", " & .ChargeID
                 sSQL &= ", " & typConnection.dbcConnector.Str2SQL(.Description)
                 sSQL &= ", " & .Priority
-                sSQL &= ", " & .Quantity
-                sSQL &= ", " & .FixedAmount
-                sSQL &= ", " & .Rate
+                sSQL &= ", " & .Quantity.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL &= ", " & .FixedAmount.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL &= ", " & .Rate.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL &= ", " & .TaxID
-                sSQL &= ", " & .TaxAmount
-                sSQL &= ", " & .Total
+                sSQL &= ", " & .TaxAmount.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL &= ", " & .Total.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL &= ", " & typConnection.dbcConnector.Str2SQL(.Comment)
                 sSQL &= ", " & CInt(.Override)
                 sSQL &= ", " & .GLAccountID
@@ -428,12 +428,12 @@ Public Class clsConsignmentExtraCharge
                 sSQL &= ", [ChargeID] = " & .ChargeID
                 sSQL &= ", [Description] = " & typConnection.dbcConnector.Str2SQL(.Description)
                 sSQL &= ", [Priority] = " & .Priority
-                sSQL &= ", [Quantity] = " & .Quantity
-                sSQL &= ", [FixedAmount] = " & .FixedAmount
-                sSQL &= ", [Rate] = " & .Rate
+                sSQL &= ", [Quantity] = " & .Quantity.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL &= ", [FixedAmount] = " & .FixedAmount.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL &= ", [Rate] = " & .Rate.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL &= ", [TaxID] = " & .TaxID
-                sSQL &= ", [TaxAmount] = " & .TaxAmount
-                sSQL &= ", [Total] = " & .Total
+                sSQL &= ", [TaxAmount] = " & .TaxAmount.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL &= ", [Total] = " & .Total.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL &= ", [Comment] = " & typConnection.dbcConnector.Str2SQL(.Comment)
                 sSQL &= ", [Override] = " & CInt(.Override)
                 sSQL &= ", [GLAccountID] = " & .GLAccountID
