@@ -156,6 +156,7 @@ Public Class clsConsignmentFleet
                 If Not bSuccess Then Exit For
             Next
         Catch ex As Exception
+            bSuccess = False
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
 
