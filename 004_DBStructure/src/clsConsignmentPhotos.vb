@@ -161,7 +161,9 @@ Public Class clsConsignmentPhotos
                     ' The bytes are decoded as an image and encoded again on save. Content that is
                     ' not a valid image throws here, and this method has no catch, so the
                     ' exception reaches the caller.
-                    System.Drawing.Image.FromStream(ms).Save(IO.Path.Combine(dest, sFileName))
+                    Using img As System.Drawing.Image = System.Drawing.Image.FromStream(ms)
+                        img.Save(IO.Path.Combine(dest, sFileName))
+                    End Using
                 End Using
             End If
         End If
@@ -310,7 +312,10 @@ Public Class clsConsignmentPhotos
                         Dim bytFileContent As Byte() = TryCast(row("FileContent"), Byte())
 
                         'ensure the path is correct
-                        If Not (IO.Directory.Exists(ConsignmentPhotoDirectoryPath) OrElse (IO.Directory.CreateDirectory(ConsignmentPhotoDirectoryPath)).Exists) Then Exit Sub
+                        If Not (IO.Directory.Exists(ConsignmentPhotoDirectoryPath) OrElse (IO.Directory.CreateDirectory(ConsignmentPhotoDirectoryPath)).Exists) Then
+                            typConnection.dbcConnector.RollbackTransaction()
+                            Exit Sub
+                        End If
                         ' The file is written inside the open transaction. A later rollback leaves
                         ' it on disk, and the retry deletes and rewrites it.
                         If bytFileContent IsNot Nothing AndAlso IsPathInsideFolder(ConsignmentPhotoDirectoryPath, sFileName) Then
@@ -319,9 +324,9 @@ Public Class clsConsignmentPhotos
                             End If
 
                             Using ms = New System.IO.MemoryStream(bytFileContent)
-                                Dim fileBit As System.Drawing.Image = System.Drawing.Image.FromStream(ms)
-                                fileBit.Save(sFileName)
-                                fileBit = Nothing
+                                Using fileBit As System.Drawing.Image = System.Drawing.Image.FromStream(ms)
+                                    fileBit.Save(sFileName)
+                                End Using
                             End Using
                             'May need to log if a file is not able to be saved
                         End If
@@ -390,6 +395,8 @@ Public Class clsConsignmentPhotos
             typConnection.chlHandler.UserID = lngCurrentUserID
 
         Catch ex As Exception
+            ' A row's open transaction is rolled back, so the row stays queued for the next run.
+            If typConnection IsNot Nothing AndAlso typConnection.dbcConnector IsNot Nothing AndAlso typConnection.dbcConnector.IsInTransaction Then typConnection.dbcConnector.RollbackTransaction()
             ' When chlHandler cannot be used, the error goes to the Windows Application event log
             ' under source "LANTAVIA".
             If (typConnection Is Nothing) OrElse (typConnection.chlHandler Is Nothing) Then 'chlHandler may be unuseable
@@ -419,6 +426,9 @@ Public Class clsConsignmentPhotos
             End If
 
         Finally
+            If typConnection IsNot Nothing AndAlso typConnection.chlHandler IsNot Nothing Then
+                typConnection.chlHandler.UserID = lngCurrentUserID
+            End If
             ' Raised in Finally so listeners hear about every exit, including Exit Sub and
             ' exceptions.
             RaiseEvent ProcessingComplete(Me, New EventArgs) 'just to ensure that the update is complete notification is done
