@@ -489,14 +489,14 @@ Public Class clsConsignmentPlanning
                             Dim lQtyItems As Integer = .Items + .Pallets
                             If lQtyItems > 1 Then
                                 sExtraMessage = chlHandler.GetMLMessage("clsTMS_Tracking_SplitDGQuestion", New String() {.Description, .LineNumber, typConnection.mlpProcessor.FormatNumber(.DGWeightValue, "Decimal"), .DGWeightType, lQtyItems, typConnection.mlpProcessor.FormatNumber(.Weight, "Decimal")})
+                                ' Val turns a blank or non-numeric answer into 0, and the next two
+                                ' lines warn and then raise it to 1.
+                                lDGQty = Val(InputBox(sExtraMessage, "DG Summary Details"))
+                                If lDGQty = 0 Then chlHandler.MLMsg_Handler("clsTMS_Tracking_2", MsgBoxStyle.Exclamation)
+                                If lDGQty = 0 Then lDGQty = 1
                             Else
                                 lDGQty = lQtyItems
                             End If
-                            ' Val turns a blank or non-numeric answer into 0, and the next two
-                            ' lines warn and then raise it to 1.
-                            lDGQty = Val(InputBox(sExtraMessage, "DG Summary Details"))
-                            If lDGQty = 0 Then chlHandler.MLMsg_Handler("clsTMS_Tracking_2", MsgBoxStyle.Exclamation)
-                            If lDGQty = 0 Then lDGQty = 1
                         End If
                     End With
                 End If
@@ -612,12 +612,12 @@ Public Class clsConsignmentPlanning
                         End If
                     End If
 
-                    If bIsContainerType AndAlso typContainerLine IsNot Nothing Then
+                    If bSuccess AndAlso bIsContainerType AndAlso typContainerLine IsNot Nothing Then
                         typContainerLine.CNItemLineID = typCNItemLine.ID
                         bSuccess = typConnection.dbcConnector.ExecTransaction(clsConsignmentContainer.GetSQL_Update_TMS_ConsignmentContainer(typContainerLine, typConnection))
                     End If
 
-                    If bIsFleetType Then
+                    If bSuccess AndAlso bIsFleetType Then
                         ' Fleet lines are assigned to items in the same first-unlinked order as
                         ' containers.
                         typFleetLine = typFleetLines.FirstOrDefault(Function(x) x.CNItemLineID = 0)
@@ -695,7 +695,7 @@ Public Class clsConsignmentPlanning
                 Return False
             End If
 
-            Return True
+            Return bSuccess
 
         Catch ex As Exception
             If Not bUseTransaction Then typConnection.dbcConnector.RollbackTransaction()
@@ -872,7 +872,7 @@ Public Class clsConsignmentPlanning
             Dim rowItems As DataRow
             Dim l As Integer
 
-            Dim dtvLineClone As New DataView(dtvLines.Table)
+            Dim dtvLineClone As New DataView(dtvLines.Table, dtvLines.RowFilter, dtvLines.Sort, dtvLines.RowStateFilter)
             Dim sLineStatus As String = ""
             Dim lInitialStatusID As Long
             lMaxHeaderID += 1
@@ -973,7 +973,7 @@ Public Class clsConsignmentPlanning
             Dim sSQL As String = ""
             sSQL = " DECLARE @ConsignmentID BIGINT = " & lConsignmentID & vbNewLine
             sSQL &= " DECLARE @InTransitStatus INT = 5 " & vbNewLine
-            sSQL &= " SELECT TOP 1 TMS_Manifest.ID, TMS_Manifest.FromDepotID, TMS_Manifest.ToDepotID, TMS_Depot.Name AS Depot from TMS_ManifestLine " & vbNewLine
+            sSQL &= " SELECT TMS_Manifest.ID, TMS_Manifest.FromDepotID, TMS_Manifest.ToDepotID, TMS_Depot.Name AS Depot from TMS_ManifestLine " & vbNewLine
             sSQL &= " LEFT JOIN Param pTrackingStatus ON pTrackingStatus.ID = TMS_ManifestLine.LineStatusID " & vbNewLine
             sSQL &= " LEFT JOIN TMS_Manifest ON TMS_Manifest.ID = TMS_ManifestLine.ManifestID " & vbNewLine
             sSQL &= " LEFT JOIN TMS_Depot ON TMS_Depot.ID = TMS_Manifest.ToDepotID " & vbNewLine
@@ -1095,6 +1095,7 @@ Public Class clsConsignmentPlanning
                     End Select
 
             End Select
+            Return ""
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
             Return ""
