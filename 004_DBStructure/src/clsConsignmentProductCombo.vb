@@ -98,7 +98,7 @@ Public Class clsConsignmentProductCombo
         ' iEquatable
         Public Overloads Function Equals(other As ProductItem) As Boolean Implements IEquatable(Of ProductItem).Equals
             If other Is Nothing Then
-                Return True
+                Return False
             Else
                 Return Equals(Me, other)
             End If
