@@ -176,7 +176,7 @@ Public Class clsConsignmentRevenue
                 sSQL += ", " & .LineTypeID
                 sSQL += ", " & .DepotID
                 sSQL += ", " & .RevenueClassificationID
-                sSQL += ", " & .Amount
+                sSQL += ", " & .Amount.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL += ", " & typConnection.dbcConnector.Date2SQL(.RevenueDate)
                 sSQL += " ) "
 
@@ -209,7 +209,7 @@ Public Class clsConsignmentRevenue
                 sSQL += ", [LineTypeID] = " & .LineTypeID
                 sSQL += ", [DepotID] = " & .DepotID
                 sSQL += ", [RevenueClassificationID] = " & .RevenueClassificationID
-                sSQL += ", [Amount] = " & .Amount
+                sSQL += ", [Amount] = " & .Amount.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL += ", [RevenueDate] = " & typConnection.dbcConnector.Date2SQL(.RevenueDate)
                 sSQL += " WHERE "
                 sSQL += " [ID] "
