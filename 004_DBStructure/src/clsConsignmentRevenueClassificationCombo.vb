@@ -52,14 +52,14 @@ Public Class clsConsignmentRevenueClassificationCombo
         Public Function CompareTo(obj As Object) As Integer Implements IComparable.CompareTo
             Try
                 If obj Is Nothing Then Return 1
-                Return Comparer.Default.Compare(Me, DirectCast(obj, RevenueClassificationItem))
+                Return String.Compare(Me.RevenueClassificationCode, DirectCast(obj, RevenueClassificationItem).RevenueClassificationCode)
             Catch e As Exception
                 Me._typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, e, MsgBoxStyle.Critical)
             End Try
             Return 1
         End Function
         Public Overloads Function Equals(other As RevenueClassificationItem) As Boolean Implements IEquatable(Of RevenueClassificationItem).Equals
-            Return If(other Is Nothing, True, Object.Equals(Me, other))
+            Return If(other Is Nothing, False, Object.Equals(Me, other))
         End Function
     End Class
     Public Shared Function LoadRevenueClassificationDetails(ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars) As List(Of RevenueClassificationItem)
