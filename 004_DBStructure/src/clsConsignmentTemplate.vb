@@ -769,9 +769,7 @@ Public Class clsConsignmentTemplate
                 End If
                 If InsertConsignment = True Then
                     .ReceiverAddressID = clsAddress.SaveAddress(.ReceiverAddress, typConnection)
-                    If .ReceiverAddressID > -1 Then
-                        InsertConsignment = True
-                    End If
+                    InsertConsignment = .ReceiverAddressID > -1
                 End If
 
                 ' Create the prefix lines
