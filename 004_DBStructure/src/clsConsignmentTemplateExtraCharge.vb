@@ -64,17 +64,17 @@ Public Class clsConsignmentTemplateExtraCharge
                 GetSQL_Insert_TMS_ConsignmentExtraCharges = GetSQL_Insert_TMS_ConsignmentExtraCharges & " VALUES "
                 GetSQL_Insert_TMS_ConsignmentExtraCharges = GetSQL_Insert_TMS_ConsignmentExtraCharges & " ( "
                 GetSQL_Insert_TMS_ConsignmentExtraCharges = GetSQL_Insert_TMS_ConsignmentExtraCharges & "  @ConsignmentID "
-                ' Numeric values are written as they stand. Only Description and Comment pass
-                ' through Str2SQL.
+                ' Numeric values are written unquoted; amounts use the invariant culture. Only
+                ' Description and Comment pass through Str2SQL.
                 GetSQL_Insert_TMS_ConsignmentExtraCharges = GetSQL_Insert_TMS_ConsignmentExtraCharges & ", " & .ChargeID
                 GetSQL_Insert_TMS_ConsignmentExtraCharges = GetSQL_Insert_TMS_ConsignmentExtraCharges & ", " & typConnection.dbcConnector.Str2SQL(.Description)
                 GetSQL_Insert_TMS_ConsignmentExtraCharges = GetSQL_Insert_TMS_ConsignmentExtraCharges & ", " & .Priority
-                GetSQL_Insert_TMS_ConsignmentExtraCharges = GetSQL_Insert_TMS_ConsignmentExtraCharges & ", " & .Quantity
-                GetSQL_Insert_TMS_ConsignmentExtraCharges = GetSQL_Insert_TMS_ConsignmentExtraCharges & ", " & .FixedAmount
-                GetSQL_Insert_TMS_ConsignmentExtraCharges = GetSQL_Insert_TMS_ConsignmentExtraCharges & ", " & .Rate
+                GetSQL_Insert_TMS_ConsignmentExtraCharges = GetSQL_Insert_TMS_ConsignmentExtraCharges & ", " & System.Convert.ToString(.Quantity, System.Globalization.CultureInfo.InvariantCulture)
+                GetSQL_Insert_TMS_ConsignmentExtraCharges = GetSQL_Insert_TMS_ConsignmentExtraCharges & ", " & System.Convert.ToString(.FixedAmount, System.Globalization.CultureInfo.InvariantCulture)
+                GetSQL_Insert_TMS_ConsignmentExtraCharges = GetSQL_Insert_TMS_ConsignmentExtraCharges & ", " & System.Convert.ToString(.Rate, System.Globalization.CultureInfo.InvariantCulture)
                 GetSQL_Insert_TMS_ConsignmentExtraCharges = GetSQL_Insert_TMS_ConsignmentExtraCharges & ", " & .TaxID
-                GetSQL_Insert_TMS_ConsignmentExtraCharges = GetSQL_Insert_TMS_ConsignmentExtraCharges & ", " & .TaxAmount
-                GetSQL_Insert_TMS_ConsignmentExtraCharges = GetSQL_Insert_TMS_ConsignmentExtraCharges & ", " & .Total
+                GetSQL_Insert_TMS_ConsignmentExtraCharges = GetSQL_Insert_TMS_ConsignmentExtraCharges & ", " & System.Convert.ToString(.TaxAmount, System.Globalization.CultureInfo.InvariantCulture)
+                GetSQL_Insert_TMS_ConsignmentExtraCharges = GetSQL_Insert_TMS_ConsignmentExtraCharges & ", " & System.Convert.ToString(.Total, System.Globalization.CultureInfo.InvariantCulture)
                 GetSQL_Insert_TMS_ConsignmentExtraCharges = GetSQL_Insert_TMS_ConsignmentExtraCharges & ", " & typConnection.dbcConnector.Str2SQL(.Comment)
                 ' VB converts True to -1 and False to 0, so these flags arrive as -1 or 0.
                 GetSQL_Insert_TMS_ConsignmentExtraCharges = GetSQL_Insert_TMS_ConsignmentExtraCharges & ", " & CInt(.Override)
