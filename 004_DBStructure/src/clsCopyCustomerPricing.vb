@@ -84,7 +84,7 @@ Public Class clsCopyCustomerPricing : Implements IDisposable
         If Not Me.disposedValue Then
             If disposing Then
                 ' This instance created _typCopyClass in its constructor, so it disposes it here.
-                _typCopyClass.Dispose()
+                If _typCopyClass IsNot Nothing Then _typCopyClass.Dispose()
             End If
 
         End If
