@@ -65,6 +65,9 @@ Public Class clsCopyPricingGeneric
 
             If CopyPricing = True Then
                 CopyPricing = CopyPricingToTableID(lToTableID, dteNewEffectiveDate, dteNewEndDate, dteNewReviewDate, sNotes)
+
+                ' The copy changes the loaded records, so they cannot be reused for a later load.
+                _bPricingLoaded = False
             End If
 
 
@@ -184,7 +187,10 @@ Public Class clsCopyPricingGeneric
             ' Nothing is sent when no statement was built.
             If sSQL <> "" Then
                 DeletePricingFromTableID = _typConnection.dbcConnector.ExecSQL(sSQL)
-                If DeletePricingFromTableID = False Then Exit Function
+                If DeletePricingFromTableID = False Then
+                    _typConnection.dbcConnector.RollbackTransaction()
+                    Exit Function
+                End If
             End If
 
             'Flag to delete just the pricing for the specified effective date
@@ -202,6 +208,10 @@ Public Class clsCopyPricingGeneric
                 Next
 
                 DeletePricingFromTableID = _typConnection.dbcConnector.ExecSQL(sSQL)
+                If DeletePricingFromTableID = False Then
+                    _typConnection.dbcConnector.RollbackTransaction()
+                    Exit Function
+                End If
             End If
 
             DeletePricingFromTableID = _typConnection.dbcConnector.CommitTransaction()
@@ -212,6 +222,8 @@ Public Class clsCopyPricingGeneric
             End If
 
         Catch ex As Exception
+            DeletePricingFromTableID = False
+            _typConnection.dbcConnector.RollbackTransaction()
             _typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try
 
@@ -305,8 +317,8 @@ Public Class clsCopyPricingGeneric
                                             typThisCriteria.CopyMostRecentEffDateOnly)
 
 
-            dsPricingTableType = _typConnection.dbcConnector.GetDataSet(sSQL)
             If sSQL = "" Then Exit Function
+            dsPricingTableType = _typConnection.dbcConnector.GetDataSet(sSQL)
 
             Select Case _typConnection.dbcConnector.DatasetIsEmpty(dsPricingTableType)
                 Case TrueFalseErrorType.eTrue
@@ -319,6 +331,8 @@ Public Class clsCopyPricingGeneric
                     'Load pricing headers
                     _lstAllHead.Clear()
                     For Each drRow As DataRow In dsPricingTableType.Tables(0).Rows
+                        ' A header with several periods is returned once per period; keep it once.
+                        If _lstAllHead.Any(Function(x) x.ID = CLng(drRow("ID"))) Then Continue For
                         Dim typHeader As cls_PricingHeader = clsPricing.GetPricingHeader(CLng(drRow("ID")), _typConnection)
                         _lstAllHead.Add(typHeader)
                     Next
@@ -526,6 +540,7 @@ Public Class clsCopyPricingGeneric
                     ' Stops saving periods for this header after the first failed save.
                     If bResult = False Then Exit For
                 Next
+                If bResult = False Then Exit For
 
             Next
 
@@ -600,7 +615,8 @@ Public Class clsCopyPricingGeneric
             other.dtEffectiveDate = Me.dtEffectiveDate And
             other.lFromTableID = Me.lFromTableID And
             other.lPricingCode = Me.lPricingCode And
-            other.ActiveOnly = Me.ActiveOnly
+            other.ActiveOnly = Me.ActiveOnly And
+            other.CopyMostRecentEffDateOnly = Me.CopyMostRecentEffDateOnly
 
         End Function
 
