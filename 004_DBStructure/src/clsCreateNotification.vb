@@ -110,7 +110,7 @@ Public Class clsCreateNotification
 
             ' A NULL NumField3 on the event-type param means no delay, so the event is due as soon
             ' as its date has passed.
-            Dim dblReportingDelaySeconds As Double = IIf(IsDBNull(dr("ReportingDelaySeconds")), 0, CDbl(dr("ReportingDelaySeconds")))
+            Dim dblReportingDelaySeconds As Double = If(IsDBNull(dr("ReportingDelaySeconds")), 0, CDbl(dr("ReportingDelaySeconds")))
 
 
             ' An event is due only once EventDate plus the delay is strictly earlier than now. For
@@ -131,7 +131,10 @@ Public Class clsCreateNotification
                     If typNotificationAlreadyExists IsNot Nothing AndAlso typNotificationAlreadyExists.ID > 0 Then
                         typEvent.EventProcessed = True
                         bSuccess = clsEvent.UpdateEvent(typEvent, typConnection, False)
-                        Return True
+                        If Not bSuccess Then
+                            iExceptionCount += 1
+                        End If
+                        Return bSuccess
                     End If
                 End If
             End If
@@ -283,7 +286,11 @@ Public Class clsCreateNotification
                         End If
 
                         If bSuccess AndAlso typEventSetup.SenderReceiverID > 0 Then
-                            bSuccess = AddRecipient(lNotificationID, typEventSetup, 0, typEventSetup.SenderReceiverID, enumDeliveryType, lstRecipients, typConnection, True)
+                            bSuccess = AddRecipient(lNotificationID, typEventSetup, 0, typEventSetup.SenderReceiverID, enumDeliveryType, New List(Of cls_NotificationRecipient), typConnection, True)
+                        End If
+
+                        If Not bSuccess Then
+                            Exit For
                         End If
 
 
@@ -330,6 +337,8 @@ Public Class clsCreateNotification
 
         Catch ex As Exception
             ' Rolls back any open transaction so that the event stays unprocessed for a later run.
+            bSuccess = False
+            iExceptionCount += 1
             If typConnection.dbcConnector.IsInTransaction Then
                 typConnection.dbcConnector.RollbackTransaction()
             End If
@@ -359,7 +368,7 @@ Public Class clsCreateNotification
 
                 Case eNotificationDeliveryType.File
                     lstRecipients.Add(New cls_NotificationRecipient)
-                    lstRecipients(0).FileLocation = typEventSetup.FileLocation
+                    lstRecipients(lstRecipients.Count - 1).FileLocation = typEventSetup.FileLocation
 
                 Case eNotificationDeliveryType.Email
 
@@ -507,11 +516,11 @@ Public Class clsCreateNotification
 
                 Case eNotificationDeliveryType.LiveImaging
                     lstRecipients.Add(New cls_NotificationRecipient)
-                    lstRecipients(0).FileLocation = typEventSetup.FileLocation
+                    lstRecipients(lstRecipients.Count - 1).FileLocation = typEventSetup.FileLocation
 
                 Case eNotificationDeliveryType.LiveWebservices
                     lstRecipients.Add(New cls_NotificationRecipient)
-                    lstRecipients(0).Url = typEventSetup.Url
+                    lstRecipients(lstRecipients.Count - 1).Url = typEventSetup.Url
 
 
             End Select
