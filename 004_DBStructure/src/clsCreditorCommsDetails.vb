@@ -107,13 +107,13 @@ Public Class clsCreditorCommsDetails
                             ' row whose entries the user has cleared.
                             ' GetSQL_SaveCreditorCommsDetails then emits a DELETE if the row has
                             ' an ID and nothing if it does not. The conditions are joined with
-                            ' And, so all six cells are read even when the first is non-zero.
+                            ' And, so all six values are read even when the first is non-zero.
                             If .Item("ExportMailingTypeID") = 0 _
                                     And .Item("DeliveryMethodID") = 0 _
                                     And .Item("EmailTypeID") = 0 _
                                     And .Item("AttachFileFormatTypeID") = 0 _
-                                    And .Item("TelephoneTypeID") = 0 _
-                                    And .Item("FaxTypeID") = 0 Then
+                                    And typCreditorCommsDetails(i).TelephoneTypeID = 0 _
+                                    And typCreditorCommsDetails(i).FaxTypeID = 0 Then
                                 typCreditorCommsDetails(i)._IsDeleted = True
                             End If
                         End With
@@ -397,7 +397,7 @@ Public Class clsCreditorCommsDetails
                             ) As cls_CreditorCommsDetails
         GetCreditorCommsDetails = New cls_CreditorCommsDetails
         Try
-            GetCreditorCommsDetails = GetCreditorCommsDetails(" WHERE [ID] = " & lCreditorCommsDetailsID, typConnection)
+            GetCreditorCommsDetails = GetCreditorCommsDetails(" WHERE [CreditorCommsDetails].[ID] = " & lCreditorCommsDetailsID, typConnection)
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, ex, vbCritical)
         Finally
