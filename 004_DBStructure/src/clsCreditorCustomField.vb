@@ -293,6 +293,7 @@ Public Class clsCreditorCustomField
                                                  MsgBoxStyle.Critical)
         End Try
 
+        Return New cls_CreditorCustomFields
     End Function
 
     ''' <summary>
