@@ -256,8 +256,11 @@ Public Class clsCreditorInvoiceDistribution
 				ElseIf _typCreditorDefaults.GetValue_DefaultValue("TRADECREDITOR_BY_CREDGROUP") = clsYesNoVar.Yes(typConnection) Then
 					Dim lCredGroup As Long
 					lCredGroup = GetCreditorGroup(lCreditorInvoiceID, typConnection)
-					' This branch fills only the secondary account and location pair.
+					' The group account fills the secondary pair and the default trade creditor the primary pair.
 					gcsiClient.GeneralLedger.SetTradeCreditors_ByCreditorGroup(lCredGroup, lSecondaryTradeGL_AccountID, lSecondaryTradeGL_LocationID)
+					If Not gcsiClient.GeneralLedger.SetTradeCreditor_GLDetails(lTradeGL_AccountID, lTradeGL_LocationID) Then
+						Return strSQL
+					End If
 				Else
 					If Not gcsiClient.GeneralLedger.SetTradeCreditor_GLDetails(lTradeGL_AccountID, lTradeGL_LocationID) Then
 						Return strSQL
