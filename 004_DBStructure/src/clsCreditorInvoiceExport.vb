@@ -45,12 +45,14 @@ Public Class clsCreditorInvoiceExport
             ' "C:\Exp\AP57_LH.csv".
             sFullName = sDefaultPath & sFileName
             If sFullName = "" Then Exit Try
+            Dim sContent As String = GetSampleFile(lCreditorExportHeaderID, sFullName, typConnection)
+            If sContent = "" Then Exit Try
             ' False overwrites any existing file of the same name. Encoding.UTF8 makes
             ' StreamWriter write a byte order mark first.
             Using myStreamWriter As New StreamWriter(sFullName, False, Encoding.UTF8)
                 ' sMsg already ends with vbCrLf, so WriteLine leaves one extra blank line at
                 ' the end of the file.
-                myStreamWriter.WriteLine(GetSampleFile(lCreditorExportHeaderID, sFullName, typConnection))
+                myStreamWriter.WriteLine(sContent)
                 myStreamWriter.Close()
             End Using
         Catch ex As Exception
@@ -60,8 +62,8 @@ Public Class clsCreditorInvoiceExport
     End Function
     ''' <summary>
     ''' Builds the CSV text for one export header, with one row for each non-tax distribution
-    ''' line. sFileName is used only in the unmapped-GL warning. If an exception is caught, the
-    ''' text built so far is returned.
+    ''' line. sFileName is used only in the unmapped-GL warning. If an exception is caught, or
+    ''' a line has no GL mapping, an empty string is returned.
     ''' </summary>
     Public Shared Function GetSampleFile(lCreditorExportHeaderID As Long, sFileName As String, typConnection As LANTAVIA.Interfaces.IConnectionVars) As String
         Dim sMsg As String = ""
@@ -114,7 +116,7 @@ Public Class clsCreditorInvoiceExport
             sSQL += vbCrLf & " LEFT JOIN [Creditor] ON [Creditor].[ID] = [CIH].[CreditorID]"
             sSQL += vbCrLf & " LEFT JOIN [FMS_GL_Account] ON [FMS_GL_Account].[ID] = [CI].[GL_AccountID]"
             sSQL += vbCrLf & " LEFT JOIN [FMS_GL_Location] ON [FMS_GL_Location].[ID] = [CI].[GL_LocationID]"
-            sSQL += vbCrLf & " LEFT JOIN [FMS_GL_MappingLines] ON ([CI].[GL_LocationID] = [FMS_GL_MappingLines].[GL_LocationID] and [CI].[GL_AccountID] = [FMS_GL_MappingLines].[GL_AccountID])"
+            sSQL += vbCrLf & " LEFT JOIN [FMS_GL_MappingLines] ON ([CI].[GL_LocationID] = [FMS_GL_MappingLines].[GL_LocationID] and [CI].[GL_AccountID] = [FMS_GL_MappingLines].[GL_AccountID] and [FMS_GL_MappingLines].[GL_MappingHeaderID] IN (Select [ID] from [FMS_GL_MappingHeader] where [GLMappingTypeID] = @TypeID))"
             sSQL += vbCrLf & " LEFT JOIN [FMS_GL_MappingHeader] ON ([FMS_GL_MappingHeader].[ID] = [FMS_GL_MappingLines].[GL_MappingHeaderID] and [FMS_GL_MappingHeader].[GLMappingTypeID] = @TypeID)"
             sSQL += vbCrLf & "WHERE"
             ' Only distribution lines with a positive amount are read. Zero and negative lines
@@ -183,8 +185,8 @@ Public Class clsCreditorInvoiceExport
 
                         sMsg += "," & gcmlFunction.GetValue(1 * dGLTaxAmount, -1).ToString
                         ' A missing mapping makes both columns come back empty from the left
-                        ' join. The row is still written, with the message in place of the
-                        ' distribution account.
+                        ' join. The row gets the message in place of the distribution
+                        ' account, and the whole text is dropped below.
                         If Len(.Item(i).Item("Extrend_GL_Loc").ToString & .Item(i).Item("Extrend_GL_Acct").ToString) = 0 Then
                             sMsg += ",No data match in the mapping list."
                             ' iError counts every unmapped row, but only the first 10 are
@@ -204,6 +206,7 @@ Public Class clsCreditorInvoiceExport
                 Next
             End With
             If iError > 0 Then
+                sMsg = ""
                 'Gl code is missing from mapping bar or you have provided number does not exist on the system.Export cancelled.File: &p1
                 'GL codes missing from mapping or number.&p2
                 typConnection.chlHandler.MLMsg_Handler("frmCreditorInvoiceExport_1", MsgBoxStyle.Exclamation, sFileName, sWrongGL)
@@ -212,6 +215,7 @@ Public Class clsCreditorInvoiceExport
 
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, vbCritical)
+            sMsg = ""
         End Try
         Return sMsg
     End Function
