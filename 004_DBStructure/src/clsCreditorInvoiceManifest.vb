@@ -145,7 +145,7 @@ Public Class clsCreditorInvoiceManifest
                     bExecTransaction = typConnection.dbcConnector.ExecTransaction(sSQL)
                     If bExecTransaction Then
                         sSQL = " UPDATE TMS_Manifest SET TMS_Manifest.CreditorInvoiceID = " & typCreditorInvoice.ID
-                        sSQL &= " , TMS_Manifest.InvoicedTotal = TMS_Manifest.InvoicedTotal + " & invoice.Amount
+                        sSQL &= " , TMS_Manifest.InvoicedTotal = TMS_Manifest.InvoicedTotal + " & invoice.Amount.ToString(System.Globalization.CultureInfo.InvariantCulture)
                         sSQL &= " , TMS_Manifest.SPAEmailedFlag = 1 " ' reset as we have done amendments  7/2/2017
                         sSQL &= " WHERE ID = " & invoice.ManifestID
                         bExecTransaction = typConnection.dbcConnector.ExecTransaction(sSQL)
@@ -185,7 +185,7 @@ Public Class clsCreditorInvoiceManifest
                 sSQL &= " VALUES "
                 sSQL &= " ( "
                 sSQL &= "  " & .ManifestID
-                sSQL &= ", " & .Amount
+                sSQL &= ", " & .Amount.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL &= ", " & .CreditorInvoiceID
                 sSQL &= " ) "
             End With
@@ -211,7 +211,7 @@ Public Class clsCreditorInvoiceManifest
                 sSQL = " UPDATE [FMS_CreditorInvoiceManifest] "
                 sSQL &= " SET "
                 sSQL &= " [ManifestID] = " & .ManifestID
-                sSQL &= ", [Amount] = " & .Amount
+                sSQL &= ", [Amount] = " & .Amount.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL &= ", [CreditorInvoiceID] = " & .CreditorInvoiceID
                 sSQL &= " WHERE "
                 sSQL &= " [ID] = " & .ID
