@@ -173,6 +173,7 @@ Public Class clsCreditorJournal
 
         Catch ex As Exception
             typConnection.dbcConnector.RollbackTransaction()
+            bCompleted = False
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
 
         End Try
