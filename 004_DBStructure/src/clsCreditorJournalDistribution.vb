@@ -248,7 +248,7 @@ Public Class clsCreditorJournalDistribution
 					Return strSQL
 				End If
 
-                If lCurrencyID = 0 Or lCurrencyID = clsCompanyInfo.GetCompanyInfo(typConnection).OperCurrencyID Then 'local currency
+                If lCurrencyID <= 0 Or lCurrencyID = clsCompanyInfo.GetCompanyInfo(typConnection).OperCurrencyID Then 'local currency
                     ' This is built on first use with whatever connection is passed then. It is
                     ' kept in a shared field for the life of the process.
                     If IsNothing(_typCreditorDefaults) Then _typCreditorDefaults = New clsDefaultValueVar(typConnection, "CREDITOR")
