@@ -91,6 +91,7 @@ Public Class clsCreditorJournalUpdate
     ''' </summary>
     Public Function UpdateJournal(ByVal lJournalID As Long, ByVal typConnection As IConnectionVars, Optional bIsReverse As Boolean = False, Optional bWithinTxn As Boolean = False) As Boolean
         Dim bResult As Boolean
+        Dim bOwnTxn As Boolean = False
         Try
             Dim typJournal As cls_FMS_CreditorJournal
             Dim typGLCalendar As cls_FMS_GL_Calendar = New cls_FMS_GL_Calendar
@@ -125,10 +126,10 @@ Public Class clsCreditorJournalUpdate
                     udtReverseResult = typConnection.dbcConnector.DatasetIsEmpty(dtsReverseResult)
                     Select Case udtReverseResult
                         Case TrueFalseErrorType.True, TrueFalseErrorType.False
-                            If dtsReverseResult.Tables(0).Rows(0).Item("ClosingBalanceAmount") <> typJournal.Amount Then
+                            If udtReverseResult = TrueFalseErrorType.True OrElse dtsReverseResult.Tables(0).Rows(0).Item("ClosingBalanceAmount") <> typJournal.Amount Then
                                 sBalance = ""
                                 sValue = ""
-                                sBalance = typConnection.mlpProcessor.FormatNumber(dtsReverseResult.Tables(0).Rows(0).Item("ClosingBalanceAmount"), "Currency")
+                                If udtReverseResult = TrueFalseErrorType.False Then sBalance = typConnection.mlpProcessor.FormatNumber(dtsReverseResult.Tables(0).Rows(0).Item("ClosingBalanceAmount"), "Currency")
                                 sValue = typConnection.mlpProcessor.FormatNumber(typJournal.Amount, "Currency")
                                 typConnection.chlHandler.MLMsg_Handler("clsCreditorJournalReverse_" & If(udtReverseResult = TrueFalseErrorType.True, "4", "5"), MsgBoxStyle.Exclamation, {typJournal.JournalNo, sBalance, sValue})
                                 Return False
@@ -155,7 +156,10 @@ Public Class clsCreditorJournalUpdate
             End If
 
             ' Everything above only reads, so an early return leaves no open transaction.
-            If Not bWithinTxn Then typConnection.dbcConnector.BeginTransaction()
+            If Not bWithinTxn Then
+                typConnection.dbcConnector.BeginTransaction()
+                bOwnTxn = True
+            End If
 
             If bIsReverse Then
                 ' The amount is negated in memory, so the balance, transaction and movements all
@@ -191,7 +195,7 @@ Public Class clsCreditorJournalUpdate
                 End If
             End If
         Catch ex As Exception
-            typConnection.dbcConnector.RollbackTransaction()
+            If bOwnTxn Then typConnection.dbcConnector.RollbackTransaction()
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
             bResult = False
         End Try
