@@ -14,8 +14,8 @@ Public Class clsCreditorMonthlyMovement
 #Region "Getters"
 
     ''' <summary>
-    ''' The column list leaves out MTDWithholdingTax and MTDAdjustments. On insert, those columns
-    ''' get whatever the table supplies.
+    ''' The column list includes MTDWithholdingTax and MTDAdjustments. On insert, those columns
+    ''' get the movement's amounts.
     ''' </summary>
     Public Shared Function GetSQL_Insert_MonthlyMovement(typMonthlyMovement As cls_CreditorMonthlyMovement, ByVal typConnection As IConnectionVars) As String
         Dim sSQL As String = ""
@@ -31,16 +31,20 @@ Public Class clsCreditorMonthlyMovement
                 sSQL &= ", [MTDCredits] "
                 sSQL &= ", [MTDPayments] "
                 sSQL &= ", [MTDJournals] "
+                sSQL &= ", [MTDWithholdingTax] "
+                sSQL &= ", [MTDAdjustments] "
                 sSQL &= ", [CurrencyID] "
                 sSQL &= " ) "
                 sSQL &= " VALUES "
                 sSQL &= " ( "
                 sSQL &= "  " & .CreditorID
                 sSQL &= ", " & .GLPeriodID
-                sSQL &= ", " & .MTDInvoices
-                sSQL &= ", " & .MTDCredits
-                sSQL &= ", " & .MTDPayments
-                sSQL &= ", " & .MTDJournals
+                sSQL &= ", " & .MTDInvoices.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL &= ", " & .MTDCredits.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL &= ", " & .MTDPayments.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL &= ", " & .MTDJournals.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL &= ", " & .MTDWithholdingTax.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL &= ", " & .MTDAdjustments.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL &= ", " & .CurrencyID
                 sSQL &= " ) "
             End With
@@ -67,12 +71,12 @@ Public Class clsCreditorMonthlyMovement
             With typMonthlyMovement
                 sSQL = " UPDATE [FMS_CreditorMonthlyMovement] "
                 sSQL &= " SET "
-                sSQL &= "    [MTDCredits] = [MTDCredits] + " & .MTDCredits
-                sSQL &= "   ,[MTDInvoices] = [MTDInvoices] + " & .MTDInvoices
-                sSQL &= "   ,[MTDJournals] = [MTDJournals] + " & .MTDJournals
-                sSQL &= "   ,[MTDPayments] = [MTDPayments] + " & .MTDPayments
-                sSQL &= "   ,[MTDWithholdingTax] = [MTDWithholdingTax] + " & .MTDWithholdingTax
-                sSQL &= "   ,[MTDAdjustments] = [MTDAdjustments] + " & .MTDAdjustments
+                sSQL &= "    [MTDCredits] = [MTDCredits] + " & .MTDCredits.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL &= "   ,[MTDInvoices] = [MTDInvoices] + " & .MTDInvoices.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL &= "   ,[MTDJournals] = [MTDJournals] + " & .MTDJournals.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL &= "   ,[MTDPayments] = [MTDPayments] + " & .MTDPayments.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL &= "   ,[MTDWithholdingTax] = [MTDWithholdingTax] + " & .MTDWithholdingTax.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL &= "   ,[MTDAdjustments] = [MTDAdjustments] + " & .MTDAdjustments.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL &= " WHERE [CreditorID] = " & .CreditorID
                 sSQL &= " AND [GLPeriodID] = " & .GLPeriodID
                 sSQL &= " AND [CurrencyID] = " & .CurrencyID
