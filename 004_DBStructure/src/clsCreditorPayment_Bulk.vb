@@ -504,7 +504,7 @@ Public Class clsCreditorPayment_Bulk
         Try
             Dim sCreditorPaymentBulkID As String = " @CreditorPaymentBulkID "
             sSQL = " DECLARE " & sCreditorPaymentBulkID & " AS BIGINT " & vbNewLine & vbNewLine
-            sSQL = sSQL & GetSQL_Insert_FMS_CreditorPayment_Bulk(typCreditorPayment_Bulk, bIsCommit, typConnection) & vbNewLine & vbNewLine
+            sSQL = sSQL & GetSQL_Insert_FMS_CreditorPayment_Bulk(typCreditorPayment_Bulk, Not bIsCommit, typConnection) & vbNewLine & vbNewLine
             sSQL = sSQL & " SET " & sCreditorPaymentBulkID & " = @@IDENTITY " & vbNewLine & vbNewLine
 
         Catch ex As Exception
@@ -661,7 +661,7 @@ Public Class clsCreditorPayment_Bulk
             sSQL = sSQL & "       ELSE " & vbNewLine
             sSQL = sSQL & "           [Param_ML].Description " & vbNewLine
             sSQL = sSQL & "       END " & vbNewLine
-            sSQL = sSQL & "   FROM [Param] LEFT JOIN [Param_ML] ON Param.ID = Param_ML.ParamID WHERE Param.[ID] = " & clsPayment.PaymentTypeVar(typConnection).lPaymentTypeID_Cash & vbNewLine
+            sSQL = sSQL & "   FROM [Param] LEFT JOIN [Param_ML] ON Param.ID = Param_ML.ParamID AND Param_ML.LanguageID = " & typConnection.chlHandler.Language.CurrentLanguageID & " WHERE Param.[ID] = " & clsPayment.PaymentTypeVar(typConnection).lPaymentTypeID_Cash & vbNewLine
             sSQL = sSQL & " ) " & vbNewLine
             ' In T-SQL, NULL + ' *** ' is NULL. Forcing '' keeps the fallback label non-NULL.
             sSQL = sSQL & " IF (@CashDescription IS NULL) SET @CashDescription = '' " & vbNewLine
