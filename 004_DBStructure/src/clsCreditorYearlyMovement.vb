@@ -71,14 +71,14 @@ Public Class clsCreditorYearlyMovement
                 GetSQL_UpdateYearlyMovement = " UPDATE [FMS_CreditorYearlyMovement] "
                 GetSQL_UpdateYearlyMovement += " SET "
 
-                GetSQL_UpdateYearlyMovement += "    [YTDCredits] = [YTDCredits] + " & .YTDCredits
-                GetSQL_UpdateYearlyMovement += "   ,[YTDInvoices] = [YTDInvoices] + " & .YTDInvoices
-                GetSQL_UpdateYearlyMovement += "   ,[YTDJournals] = [YTDJournals] + " & .YTDJournals
-                GetSQL_UpdateYearlyMovement += "   ,[YTDReceipts] = [YTDReceipts] + " & .YTDReceipts
-                GetSQL_UpdateYearlyMovement += "   ,[YTDWithholdingTax] = [YTDWithholdingTax] + " & .YTDWithholdingTax
-                GetSQL_UpdateYearlyMovement += "   ,[YTDAdjustments] = [YTDAdjustments] + " & .YTDAdjustments
+                GetSQL_UpdateYearlyMovement += "    [YTDCredits] = [YTDCredits] + " & .YTDCredits.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                GetSQL_UpdateYearlyMovement += "   ,[YTDInvoices] = [YTDInvoices] + " & .YTDInvoices.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                GetSQL_UpdateYearlyMovement += "   ,[YTDJournals] = [YTDJournals] + " & .YTDJournals.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                GetSQL_UpdateYearlyMovement += "   ,[YTDReceipts] = [YTDReceipts] + " & .YTDReceipts.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                GetSQL_UpdateYearlyMovement += "   ,[YTDWithholdingTax] = [YTDWithholdingTax] + " & .YTDWithholdingTax.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                GetSQL_UpdateYearlyMovement += "   ,[YTDAdjustments] = [YTDAdjustments] + " & .YTDAdjustments.ToString(System.Globalization.CultureInfo.InvariantCulture)
 
-                GetSQL_UpdateYearlyMovement += "   ,[CurrentBalance] = [CurrentBalance] + " & .CurrentBalance
+                GetSQL_UpdateYearlyMovement += "   ,[CurrentBalance] = [CurrentBalance] + " & .CurrentBalance.ToString(System.Globalization.CultureInfo.InvariantCulture)
 
                 ' A row is identified by creditor, currency and year together, so each
                 ' currency keeps its own totals.
@@ -89,7 +89,7 @@ Public Class clsCreditorYearlyMovement
                 GetSQL_UpdateYearlyMovement += " UPDATE [FMS_CreditorYearlyMovement] "
                 GetSQL_UpdateYearlyMovement += " SET "
 
-                GetSQL_UpdateYearlyMovement += "   [CurrentBalance] = [CurrentBalance] + " & .CurrentBalance
+                GetSQL_UpdateYearlyMovement += "   [CurrentBalance] = [CurrentBalance] + " & .CurrentBalance.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 GetSQL_UpdateYearlyMovement += " FROM [FMS_CreditorYearlyMovement] "
                 GetSQL_UpdateYearlyMovement += " INNER JOIN [FMS_GL_Year] ON [FMS_GL_Year].[ID] = [FMS_CreditorYearlyMovement].[GLYearID] "
                 GetSQL_UpdateYearlyMovement += " WHERE [FMS_CreditorYearlyMovement].[CreditorID] = " & .CreditorID
