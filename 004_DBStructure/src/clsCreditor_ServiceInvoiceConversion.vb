@@ -357,6 +357,7 @@ Public Class clsCreditor_ServiceInvoiceConversion
 
             Dim typTaxInvoice As cls_FMS_CreditorInvoice
             typTaxInvoice = GetTaxInvoice(typNewServiceInvoice, dteTaxInvoiceDate, typConnection)
+            If typTaxInvoice.InvoiceDistributions Is Nothing OrElse typTaxInvoice.InvoiceDistributions.Length = 0 Then Exit Try
 
 
             If bInGlobalTransaction = True Then
@@ -375,7 +376,7 @@ Public Class clsCreditor_ServiceInvoiceConversion
 
             '----------------------------------------------------------
             ' Insert New Invoice
-            If ConvertServiceInvoiceToTaxInvoice = True Then clsCreditorInvoice.InsertFMS_CreditorInvoice(typTaxInvoice, typConnection, True)
+            If ConvertServiceInvoiceToTaxInvoice = True Then ConvertServiceInvoiceToTaxInvoice = clsCreditorInvoice.InsertFMS_CreditorInvoice(typTaxInvoice, typConnection, True)
             '----------------------------------------------------------
 
             ' Update Ledger
