@@ -436,6 +436,7 @@ Partial Public Class clsCustomerOrder
             ' Only a query error aborts. An order with no lines carries on.
             If typConnection.dbcConnector.DatasetIsEmpty(dsCustomerOrderLines) = LANTAVIA.Enums.TrueFalseErrorType.Error Then
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                If Not bWithinTxn Then typConnection.dbcConnector.RollbackTransaction()
                 Return False
             End If
 
@@ -469,7 +470,7 @@ Partial Public Class clsCustomerOrder
                 With dsDB.Tables(0)
                     For lRow As Integer = 0 To .Rows.Count - 1
                         With .Rows(lRow)
-                            bOK = clsGMStockTransactionAdvice.AddTransactionAdvice(.Item("TransactionRequestID"), "E", .Item("QtyOrdered"), "", "", "", sErrorDescription, typConnection)
+                            If bOK Then bOK = clsGMStockTransactionAdvice.AddTransactionAdvice(.Item("TransactionRequestID"), "E", .Item("QtyOrdered"), "", "", "", sErrorDescription, typConnection)
                             ' Stops at the first advice that fails.
                             If Not bOK Then Exit For
                         End With
@@ -488,6 +489,7 @@ Partial Public Class clsCustomerOrder
                 Select Case typConnection.dbcConnector.DatasetIsEmpty(dsDB)
                     Case LANTAVIA.Enums.TrueFalseErrorType.Error
                         typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                        bOK = False
                     Case LANTAVIA.Enums.TrueFalseErrorType.True
 
                     Case LANTAVIA.Enums.TrueFalseErrorType.False
@@ -531,7 +533,8 @@ Partial Public Class clsCustomerOrder
 
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
-            typConnection.dbcConnector.RollbackTransaction()
+            bOK = False
+            If Not bWithinTxn Then typConnection.dbcConnector.RollbackTransaction()
         End Try
 
         Return bOK
