@@ -175,7 +175,11 @@ Partial Public Class clsCustomerOrder
                         typTransaction = typTransaction.Clone
                         typTransaction.Qty *= -1
                         typTransaction.TransactionQty *= -1
-                        typTransaction.BinLocationID = drRow("BinLocationID")
+                        If IsDBNull(drRow("BinLocationID")) = False Then
+                            typTransaction.BinLocationID = drRow("BinLocationID")
+                        Else
+                            typTransaction.BinLocationID = Nothing
+                        End If
                         lstTransactions.Add(typTransaction)
                     End If
 
