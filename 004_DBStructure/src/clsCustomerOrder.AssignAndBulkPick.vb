@@ -184,8 +184,8 @@ Partial Public Class clsCustomerOrder
         typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException)
       End If
 
-      If (bOK AndAlso typBulkSlip.StatusID = lStatusIDOutstanding) _
-      Or typBulkSlip.StatusID = lStatusIDPicking Then
+      If bOK AndAlso (typBulkSlip.StatusID = lStatusIDOutstanding _
+      Or typBulkSlip.StatusID = lStatusIDPicking) Then
         ' This runs after the commit, so the order just removed no longer counts as being on the
         ' slip.
         CancelBulkPickIfEmpty(typBulkSlip.ID, typConnection)
