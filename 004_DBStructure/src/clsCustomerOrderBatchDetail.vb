@@ -906,6 +906,7 @@ Public Class clsCustomerOrderBatchDetail
             Dim decAvailQty As Decimal
             Dim lTempProductUOM As Long
             Dim decTempAvailQty As Decimal = Nothing
+            Dim bFirstLine As Boolean = True
 
             For Each dtrLine As DataRowView In dtvBatchBinGrouping
                 If dtrLine("ProdWHBatchBinID") > 0 Then
@@ -921,7 +922,8 @@ Public Class clsCustomerOrderBatchDetail
                 ' row, so this depends on the sort above keeping a group's rows next to each
                 ' other. Rows of one group that are not adjacent would be recalculated more than
                 ' once.
-                If lID <> lItem OrElse lPackageID <> lPacakgeItem Then
+                If bFirstLine OrElse lID <> lItem OrElse lPackageID <> lPacakgeItem Then
+                    bFirstLine = False
                     lItem = lID
                     lPacakgeItem = lPackageID
 
@@ -1011,11 +1013,12 @@ Public Class clsCustomerOrderBatchDetail
                     ' conversion of 1.
                     If .ProductID <> typCustomerOrderLine.ProductID And .ProductID > 0 Then
                         typProdAltUOM.ConversionQty = 1
+                        lProductUOM = 0
                     End If
                     lBinID = .ProdWHBatchBinID
                     decOrderedQty = .QtyOrdered
                     decOrderedUOMQty = decOrderedQty * typProdAltUOM.ConversionQty
-                    .SOHQtyOrdered = decOrderedQty
+                    .SOHQtyOrdered = decOrderedUOMQty
 
                     decOrderedQty = .QtyShipped
                     decOrderedUOMQty = decOrderedQty * typProdAltUOM.ConversionQty
