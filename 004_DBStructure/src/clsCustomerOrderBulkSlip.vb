@@ -737,13 +737,16 @@ Public Class clsCustomerOrderBulkSlip
                 New clsLANTAVIAForms(typConnection,
                                 enumLANTAVIAFormsReportItem.CustomerOrderLabel,
                                 enumLANTAVIAFormsOutputDestination.Printer)
-            rptConsLabels.Criteria("ConsignmentID") = lstConsignments
-            rptConsLabels.Criteria("IsPickedStock") = 1
-            rptConsLabels.Criteria("CustomerOrderID") = lstOrders
-            rptConsLabels.SetLegacyArguments(lstConsignments, pstSettings)
-            rptConsLabels.PrinterSettings = pstSettings
-            rptConsLabels.Print()
-            rptConsLabels.Dispose()
+            Try
+                rptConsLabels.Criteria("ConsignmentID") = lstConsignments
+                rptConsLabels.Criteria("IsPickedStock") = 1
+                rptConsLabels.Criteria("CustomerOrderID") = lstOrders
+                rptConsLabels.SetLegacyArguments(lstConsignments, pstSettings)
+                rptConsLabels.PrinterSettings = pstSettings
+                rptConsLabels.Print()
+            Finally
+                rptConsLabels.Dispose()
+            End Try
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
