@@ -222,7 +222,7 @@ Public Class clsCustomerOrderChangeLog
             ' Event code comes from the Param row that matches this reason, field and principal. A
             ' missing order matches rows with Numfield3 = 0. Each matching config row yields one
             ' output row.
-            sSql &= " LEFT JOIN Param as PRSF On PRSF.Numfield1 = CLG.ReasonID AND PRSF.Numfield2 =  CLG.ChangedFieldID AND PRSF.Numfield3 = isnull(ORD.PrincipalID, 0) "
+            sSql &= " LEFT JOIN Param as PRSF On PRSF.Param = 'CUSTOMER_ORDER_CHANGE_LOG_REASON_FIELD' AND PRSF.Active = 1 AND PRSF.Numfield1 = CLG.ReasonID AND PRSF.Numfield2 =  CLG.ChangedFieldID AND PRSF.Numfield3 = isnull(ORD.PrincipalID, 0) "
             ' Appended as given. It must begin with WHERE (or another clause) and use the CLG
             ' alias, e.g. " WHERE CLG.ID = 42".
             sSql &= sCondition
@@ -288,7 +288,7 @@ Public Class clsCustomerOrderChangeLog
             Next
             ' Rows are not filtered by principal here. PrincipalID is returned so the caller can
             ' filter.
-            sSql = "SELECT PRM.*, FLD.Code as FieldName, RSN.ID as ReasonID, RSN.NumField1 as PrincipalID, RSN.Code as ReasonCode, RSN.Description as ReasonDescription"
+            sSql = "SELECT PRM.*, FLD.Code as FieldName, RSN.ID as ReasonID, PRM.Numfield3 as PrincipalID, RSN.Code as ReasonCode, RSN.Description as ReasonDescription"
             sSql &= " FROM Param PRM"
             ' Numfield1 of the reason-field row points to the reason and Numfield2 to the field,
             ' the same links CheckIfNeedToLogThisFieldName uses.
@@ -332,15 +332,14 @@ Public Class clsCustomerOrderChangeLog
                     If lFieldID > 0 Then
                         Try
                             ' Members that are not properties fail this cast. The empty Catch
-                            ' below then skips them, as it does a property whose value is Nothing
-                            ' when ToString is called.
+                            ' below then skips them.
                             propOriginal = DirectCast(typOriginalObject.GetType().GetMember(typMember.Name)(0), System.Reflection.PropertyInfo)
                             propNew = DirectCast(typNewObject.GetType().GetMember(typMember.Name)(0), System.Reflection.PropertyInfo)
 
                             ' Values are compared as text, so two values that print the same are
                             ' treated as unchanged.
-                            If propOriginal.GetValue(typOriginalObject).ToString <> propNew.GetValue(typNewObject).ToString Then
-                                clsCommonFunctions.DebugWriteline(typMember.Name & " " & propOriginal.GetValue(typOriginalObject).ToString & " " & propNew.GetValue(typNewObject).ToString)
+                            If Convert.ToString(propOriginal.GetValue(typOriginalObject)) <> Convert.ToString(propNew.GetValue(typNewObject)) Then
+                                clsCommonFunctions.DebugWriteline(typMember.Name & " " & Convert.ToString(propOriginal.GetValue(typOriginalObject)) & " " & Convert.ToString(propNew.GetValue(typNewObject)))
 
                                 'Dont Log DeliveryDate when empty
                                 If sFieldName = "DeliveryDate" Then
@@ -363,12 +362,12 @@ Public Class clsCustomerOrderChangeLog
                                     .ReasonID = _lOneReasonID
                                     .ChangedFieldID = lFieldID
                                     .CustomerOrderID = typNewObject.ID
-                                    .ValueBefore = propOriginal.GetValue(typOriginalObject).ToString
+                                    .ValueBefore = Convert.ToString(propOriginal.GetValue(typOriginalObject))
                                     ' An unset Date prints as this text in the culture this
                                     ' expects. It is stored as empty so the log shows no
                                     ' placeholder date.
                                     If .ValueBefore = "1/01/0001 12:00:00 AM" Then .ValueBefore = ""
-                                    .ValueAfter = propNew.GetValue(typNewObject).ToString
+                                    .ValueAfter = Convert.ToString(propNew.GetValue(typNewObject))
                                     If .ValueAfter = "1/01/0001 12:00:00 AM" Then .ValueAfter = ""
                                     ._PrincipalID = typNewObject.PrincipalID
                                     ._ChangedFieldName = typMember.Name
