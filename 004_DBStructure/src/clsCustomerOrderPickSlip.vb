@@ -69,6 +69,15 @@ Public Class clsCustomerOrderPickSlip
     WriteOnly Property IsDespatch() As Boolean
         Set(ByVal Value As Boolean)
             _bDespatchDocket = Value
+            ' Pick-slip options read by the constructor do not apply to despatch dockets.
+            If Value Then
+                _bCombineProductBatch = False
+                _bShowPalletBreakdown = False
+                _bShowCartonQty = False
+                _lCartonUOMID = 0
+                _sCartonUOMCode = ""
+                _bShowInnerOuter = False
+            End If
         End Set
     End Property
     Private _bCombineProductBatch As Boolean = False
@@ -118,14 +127,14 @@ Public Class clsCustomerOrderPickSlip
             Next
 
             typCustOrderp = New clsLANTAVIAForms(typConnection, enumLANTAVIAFormsReportItem.LANTAVIA_FORM_CUSTOMER_ORDER_PICK_SLIP, enumLANTAVIAFormsOutputDestination.cLANTAVIAFormsOutputDestination_PrintPreview)
-            ' RDLC formats get the whole ID list as one report criterion. Other formats build each
+            ' RDLC formats get the whole picked ID list as one report criterion. Other formats build each
             ' order here and print all of them as one job.
             Select Case typCustOrderp.ReportFormat
                 Case enumLANTAVIAFormsReportFormat.cLANTAVIAFormsReportFormat_RDLC
-                    typCustOrderp.Criteria("CustomerOrderID") = lstCustomerOrderIDs
+                    typCustOrderp.Criteria("CustomerOrderID") = lstPickedCustOrderIDs
                     typCustOrderp.Print()
                 Case Else
-                    PrintBatchCustomerOrders(lstCustomerOrderIDs, typConnection)
+                    PrintBatchCustomerOrders(lstPickedCustOrderIDs, typConnection, sPickingSlipPrinterName)
             End Select
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
@@ -289,8 +298,11 @@ Public Class clsCustomerOrderPickSlip
                         _bReprinted = False
                     End If
                     sReportPages = typCOP.PrintDocument(False, typConnection, sPrinterName)
-                    hshImages = typCOP.Images
+                    For Each oKey As Object In typCOP.Images.Keys
+                        hshImages(oKey) = typCOP.Images(oKey)
+                    Next
                 End With
+                If sReportPages Is Nothing Then Continue For
 
                 ' Grows the combined array by the new order's page count. With 3 pages held and 2
                 ' new, ReDim to upper bound 4 gives 5 slots, filled from index 3.
@@ -328,8 +340,11 @@ Public Class clsCustomerOrderPickSlip
                     typCustOrderDD = New clsCustomerOrderPickSlip(typCustomerOrders, typConnection)
                     typCustOrderDD.IsDespatch = True
                     sReportPages = typCustOrderDD.PrintDocument(False, typConnection)
-                    hshImages = typCustOrderDD.Images
+                    For Each oKey As Object In typCustOrderDD.Images.Keys
+                        hshImages(oKey) = typCustOrderDD.Images(oKey)
+                    Next
                 End With
+                If sReportPages Is Nothing Then Continue For
 
                 iContinueAt = sDocument.Length
 
@@ -1194,7 +1209,7 @@ Public Class clsCustomerOrderPickSlip
             stbMessage.Replace("%CustPhone%", HttpUtility.HtmlEncode(clsTelephone.GetDefaultPhoneFax(_typCustomerOrder.Customer.TelephoneNumbers, TelephoneType.Phone, typConnection)))
             stbMessage.Replace("%CustFax%", HttpUtility.HtmlEncode(clsTelephone.GetDefaultPhoneFax(_typCustomerOrder.Customer.TelephoneNumbers, TelephoneType.Facsimile, typConnection)))
             stbMessage.Replace("%OrderNo%", HttpUtility.HtmlEncode(_typCustomerOrder.OrderNo))
-            stbMessage.Replace("%PrintDate%", HttpUtility.HtmlEncode(typConnection.mlpProcessor.FormatDate(_typCustomerOrder.DeliveryDate)))
+            stbMessage.Replace("%PrintDate%", HttpUtility.HtmlEncode(typConnection.mlpProcessor.FormatDate(Now)))
             stbMessage.Replace("%DelDate%", HttpUtility.HtmlEncode(typConnection.mlpProcessor.FormatDate(_typCustomerOrder.DeliveryDate)))
             stbMessage.Replace("%CustName%", HttpUtility.HtmlEncode(_typCustomerOrder.Customer.DebtorName))
             stbMessage.Replace("%CustDetails%", HttpUtility.HtmlEncode(sDebtorFullAddress))
@@ -1311,7 +1326,7 @@ Public Class clsCustomerOrderPickSlip
                 ' A line split across pages adds to the totals only on the page where its last
                 ' rows are placed, so it counts once. For example, 12 units at weight 0.5 add 6.
                 If _bLineContinued = False Then
-                    Dim decCustQtyOrdered As Integer = CInt(_dtsOrderLines.Tables(0).Rows(_iLineCounter)("QtyShipped"))
+                    Dim decCustQtyOrdered As Decimal = CDec(_dtsOrderLines.Tables(0).Rows(_iLineCounter)("QtyShipped"))
                     _decProductVolumeTotal += _dtsOrderLines.Tables(0).Rows(_iLineCounter).Item("ProductVolume") * decCustQtyOrdered
                     _decProductWeightTotal += _dtsOrderLines.Tables(0).Rows(_iLineCounter).Item("ProductWeight") * decCustQtyOrdered
                     _decProductMinFillWeightTotal += _dtsOrderLines.Tables(0).Rows(_iLineCounter).Item("ProductMinFillWeight") * decCustQtyOrdered
@@ -1462,7 +1477,7 @@ Public Class clsCustomerOrderPickSlip
                                     decTotalQty += drQtyRow.Item("QtyShipped")
                                 Next
                             Else
-                                decTotalQty += Val(_dtvBinDetails.Item(_iLineCounter).Item("QtyShipped").ToString)
+                                decTotalQty = Val(_dtvBinDetails.Item(_iLineCounter).Item("QtyShipped").ToString)
                             End If
 
                             ' A run start that does not fit is left for the next page. Its totals
@@ -1504,7 +1519,7 @@ Public Class clsCustomerOrderPickSlip
                             End If
                             ReplaceBatchBinVariables(stbMessage, _dtvBinDetails.Item(_iLineCounter), drCustOrderLine.Item("ProductUOMID"), iAvailableLineHeight, typConnection)
                             If _dtvDGData.Count <> 0 Then
-                                ReplaceDGInfo(stbMessage, _dtvDGData.Item(0), iAvailableLineHeight, decTotalQty, typConnection)
+                                ReplaceDGInfo(stbMessage, _dtvDGData.Item(0), iAvailableLineHeight, clsUnitOfMeasure.GetStockOnHandUOMQty(CLng(drCustOrderLine.Item("ProductUOMID")), decTotalQty, typConnection), typConnection)
                             End If
                             clsCommonFunctions.SetXMLPosition(stbMessage, "LineYPlus", iAvailableLineHeight, typConnection)
                             iSectionHeight += (iDetailHeight + iBatchDetailHeight)
@@ -1877,7 +1892,7 @@ Public Class clsCustomerOrderPickSlip
             '-- Populate Dangerous goods data
             _dtvDGData.RowFilter = "ProductID=" & _dtsOrderLines.Tables(0).Rows(_iLineCounter).Item("ProductID")
 
-            If iAvailable < iDetailHeight Then
+            If _dtvDGData.Count > 0 AndAlso iAvailable < iDetailHeight Then
                 _bMoreToCome = True
                 _bLineContinued = True
                 Exit Try
