@@ -405,12 +405,12 @@ Public Class clsCustomerOrderShipmentDetail
         sSQL &= ", " & .ReferenceID
         sSQL &= ", " & .Qty
         sSQL &= ", " & .PackageTypeID
-        sSQL &= ", " & .PackageWeight
-        sSQL &= ", " & .TotalWeight
-        sSQL &= ", " & .Length
-        sSQL &= ", " & .Width
-        sSQL &= ", " & .Height
-        sSQL &= ", " & .Volume
+        sSQL &= ", " & .PackageWeight.ToString(System.Globalization.CultureInfo.InvariantCulture)
+        sSQL &= ", " & .TotalWeight.ToString(System.Globalization.CultureInfo.InvariantCulture)
+        sSQL &= ", " & .Length.ToString(System.Globalization.CultureInfo.InvariantCulture)
+        sSQL &= ", " & .Width.ToString(System.Globalization.CultureInfo.InvariantCulture)
+        sSQL &= ", " & .Height.ToString(System.Globalization.CultureInfo.InvariantCulture)
+        sSQL &= ", " & .Volume.ToString(System.Globalization.CultureInfo.InvariantCulture)
         sSQL &= " ) "
 
       End With
@@ -481,12 +481,12 @@ Public Class clsCustomerOrderShipmentDetail
         sSQL &= ", [ReferenceID] = " & .ReferenceID
         sSQL &= ", [Qty] = " & .Qty
         sSQL &= ", [PackageTypeID] = " & .PackageTypeID
-        sSQL &= ", [PackageWeight] = " & .PackageWeight
-        sSQL &= ", [TotalWeight] = " & .TotalWeight
-        sSQL &= ", [Length] = " & .Length
-        sSQL &= ", [Width] = " & .Width
-        sSQL &= ", [Height] = " & .Height
-        sSQL &= ", [Volume] = " & .Volume
+        sSQL &= ", [PackageWeight] = " & .PackageWeight.ToString(System.Globalization.CultureInfo.InvariantCulture)
+        sSQL &= ", [TotalWeight] = " & .TotalWeight.ToString(System.Globalization.CultureInfo.InvariantCulture)
+        sSQL &= ", [Length] = " & .Length.ToString(System.Globalization.CultureInfo.InvariantCulture)
+        sSQL &= ", [Width] = " & .Width.ToString(System.Globalization.CultureInfo.InvariantCulture)
+        sSQL &= ", [Height] = " & .Height.ToString(System.Globalization.CultureInfo.InvariantCulture)
+        sSQL &= ", [Volume] = " & .Volume.ToString(System.Globalization.CultureInfo.InvariantCulture)
         sSQL &= " WHERE "
         sSQL &= " [ID] "
         sSQL &= " = "
