@@ -71,6 +71,7 @@ Public Class clsCycleCountDays
 
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, vbCritical)
+            bReturn = False
         End Try
 
         Return bReturn
