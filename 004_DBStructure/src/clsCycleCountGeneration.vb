@@ -149,6 +149,8 @@ Public Class clsCycleCountGeneration
                 If dicCountsToMake.ContainsKey(tCountKey) = False Then
                     lstProducts = New List(Of Long)
                     dicCountsToMake.Add(tCountKey, lstProducts)
+                Else
+                    lstProducts = dicCountsToMake(tCountKey)
                 End If
 
                 lstProducts.Add(CLng(drProduct.Item("ProductID")))
