@@ -556,7 +556,7 @@ Public Class clsDGMatrix
                     End If
             End Select
 
-            sSQL = GetSQL_CheckUNIDNumberClash(lstPlanningID, lTransportPackageID, typConnection)
+            sSQL = GetSQL_TransportPackageCheckUNIDNumberClash(lstPlanningID, lTransportPackageID, typConnection)
             ds = typConnection.dbcConnector.GetDataSet(sSQL)
 
             Select Case typConnection.dbcConnector.DatasetIsEmpty(ds)
@@ -669,10 +669,10 @@ Public Class clsDGMatrix
 
     End Function
     ''' <summary>
-    ''' Collects UN numbers from TMS_TransportPackageLine, filtered by its ManifestID column,
+    ''' Collects UN numbers from TMS_TransportPackageLine, filtered by its TransportPackageID column,
     ''' together with those on the planning records.
     ''' </summary>
-    Private Shared Function GetSQL_TransportPackageCheckUNIDNumberClash(ByVal lstPlanningID As List(Of Long), ByVal lManifestID As Long, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars) As String
+    Private Shared Function GetSQL_TransportPackageCheckUNIDNumberClash(ByVal lstPlanningID As List(Of Long), ByVal lTransportPackageID As Long, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars) As String
         Dim sSQL As String = ""
         Try
             'Create table of DGUNIDNumbers
@@ -690,7 +690,7 @@ Public Class clsDGMatrix
             sSQL &= vbTab & "LEFT JOIN TMS_ConsignmentLine AS ConsignLine ON ConsignLine.ConsignmentID = TMS_TransportPackageLine.ConsignmentID AND TMS_TransportPackageLine.CNItemLineID = 0 " & vbNewLine
             sSQL &= vbTab & "LEFT JOIN TMS_CNItemLine on TMS_CNItemLine.ID = TMS_TransportPackageLine.CNItemLineID " & vbNewLine
             sSQL &= vbTab & "LEFT JOIN TMS_ConsignmentLine AS ItemLine ON ItemLine.ID = TMS_CNItemLine.ConsignmentLineID " & vbNewLine
-            sSQL &= vbTab & "WHERE TMS_TransportPackageLine.ManifestID = " & lManifestID & vbNewLine
+            sSQL &= vbTab & "WHERE TMS_TransportPackageLine.TransportPackageID = " & lTransportPackageID & vbNewLine
             sSQL &= vbTab & "AND ISNULL(ConsignLine.DGClassID, ItemLine.DGClassID) > 0 " & vbNewLine
             sSQL &= vbTab & "GROUP BY ConsignLine.DGUNIDNumber, ItemLine.DGUNIDNumber " & vbNewLine
 
