@@ -268,7 +268,7 @@ Public Class clsDTFTP
         Else
           If Not .TargetDirectory.EndsWith("/") Then .TargetDirectory &= "/"
         End If
-        If FTP_DirectoryExist(typConnection, typAction, .TargetDirectory) = True Then FTP_Directory_Delete(typConnection, typAction, .TargetDirectory)
+        If FTP_DirectoryExist(typConnection, typAction, .TargetDirectory) = False Then FTP_Directory_Create(typConnection, typAction, .TargetDirectory)
         ' Every listed entry is moved; the pattern in SourceFile is not compared with the names
         ' here.
         If .SourceFile.IndexOf("*") >= 0 Then
@@ -545,12 +545,13 @@ Public Class clsDTFTP
         If .TargetDirectory = "" Then Exit Function
         If IO.Directory.Exists(.TargetDirectory) Then
           Dim objDir2Delete As _
-            New ManagementObject("Win32_Directory.Name='" & .TargetDirectory & "'")
+            New ManagementObject("Win32_Directory.Name='" & .TargetDirectory.Replace("\", "\\").Replace("'", "\'") & "'")
           objDir2Delete.Get()
           bOk = (Val(objDir2Delete.InvokeMethod("Delete", Nothing, Nothing).Properties("ReturnValue").Value) = 0)
+        Else
+          bOk = True
         End If
       End With
-      bOk = True
     Catch ex As Exception
       typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
     End Try
