@@ -37,7 +37,7 @@ Public Class clsDTFolder
                 If Directory.Exists(.TargetDirectory) Then
                     Dim oFolder As System.Management.ManagementObject
                     ' Now if the folder exists, delete it
-                    oFolder = New System.Management.ManagementObject("Win32_Directory.Name='" & .TargetDirectory & "'")
+                    oFolder = New System.Management.ManagementObject("Win32_Directory.Name='" & .TargetDirectory.Replace("\", "\\").Replace("'", "\'") & "'")
                     ' Get binds to the WMI instance and throws if the path cannot be resolved,
                     ' which is then reported to the handler.
                     oFolder.Get()
@@ -45,9 +45,10 @@ Public Class clsDTFolder
                     ' removed together with its contents.
                     bRetValue = (Val(oFolder.InvokeMethod("Delete", Nothing, Nothing).Properties("ReturnValue").Value) = 0)
 
+                Else
+                    bRetValue = True
                 End If
             End With
-            bRetValue = True
 
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
