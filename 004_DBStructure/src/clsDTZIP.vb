@@ -29,12 +29,15 @@ Public Class clsDTZIP
                     objZip.CreateZip(.TargetDirectory & .TargetFile, .SourceDirectory, True, Nothing)
                 Else
                     Dim zipFile As ZipFile = ZipFile.Create(.TargetDirectory & .TargetFile)
-                    zipFile.BeginUpdate()
-                    ' The entry name is SourceFile alone, so no folder path is stored in the
-                    ' archive.
-                    zipFile.Add(typAction.SourceDirectory & typAction.SourceFile, typAction.SourceFile)
-                    zipFile.CommitUpdate()
-                    zipFile.Close()
+                    Try
+                        zipFile.BeginUpdate()
+                        ' The entry name is SourceFile alone, so no folder path is stored in the
+                        ' archive.
+                        zipFile.Add(typAction.SourceDirectory & typAction.SourceFile, typAction.SourceFile)
+                        zipFile.CommitUpdate()
+                    Finally
+                        zipFile.Close()
+                    End Try
                 End If
             End With
             zipResult = True
