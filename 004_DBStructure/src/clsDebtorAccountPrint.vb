@@ -148,8 +148,8 @@ Public Class clsDebtorAccountPrint
                     PrintDebtorAccountToPDF = True
                 End If
             Else
-                ' Success here means the returned stream has content.
-                If clsDebtorAccount.PrintDocument_Stream(False, typPeriod).Length > 0 Then
+                ' Success here means pages were produced for the PDF file.
+                If clsDebtorAccount.PrintDocument(False, typPeriod, sPdfOutputFolder + sFilename).Length > 0 Then
                     PrintDebtorAccountToPDF = True
                 End If
             End If
@@ -914,7 +914,8 @@ Public Class clsDebtorAccountPrint
                             sSQL = sSQL.Replace("%PERIOD%", _typConnection.dbcConnector.Str2SQL(_typPeriod.GLPeriod))
                             sSQL = sSQL.Replace("%LangID%", _typConnection.chlHandler.Language.CurrentLanguageID)
                             sSQL = sSQL.Replace("%IncludeChildDebtors%", 0)
-                            ' The stored SQL must also be valid with only an ORDER BY appended.
+                            ' Children use the same hidden-on-statement filter as the parent.
+                            sSQL &= " WHERE HideOnStatement = 0 "
                             sSQL &= " ORDER BY Reference,DocType,TxnDate "
                             _dtsTransactions = _typConnection.dbcConnector.GetDataSet(sSQL)
                             Select Case _typConnection.dbcConnector.DatasetIsEmpty(_dtsTransactions)
