@@ -117,6 +117,8 @@ Public Class clsDebtorCommsDetails
 					Next
 
 				Case LANTAVIA.Enums.TrueFalseErrorType.Error
+					typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+					Return False
 			End Select
 
 			Return True
