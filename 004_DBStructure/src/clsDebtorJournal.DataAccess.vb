@@ -125,8 +125,8 @@ Public Class clsDebtorJournal
       ' The prefix is looked up before any transaction begins. lWarehouseID defaults to 0 when no
       ' warehouse is passed.
       Dim sOrderNumberPrefix As String = clsWarehouse.GetOrderNumberPrefix_IfUsed(lWarehouseID, typConnection)
-      ' When bInTransaction is True the caller owns the transaction. In the normal path this
-      ' method neither begins, commits nor rolls back, so the caller must act on a False result.
+      ' When bInTransaction is True the caller owns the transaction. This method then neither
+      ' begins, commits nor rolls back, so the caller must act on a False result.
       If bInTransaction = False Then
         typConnection.dbcConnector.BeginTransaction()
       End If
@@ -147,7 +147,7 @@ Public Class clsDebtorJournal
       End If
 
       'Auto Journal Mapping 
-      If clsClientPreferences.GetClientPrefDefaultID("AUTO_UPDATE", typConnection) = clsYesNoVar.Yes(typConnection) Then
+      If bolReturn = True AndAlso clsClientPreferences.GetClientPrefDefaultID("AUTO_UPDATE", typConnection) = clsYesNoVar.Yes(typConnection) Then
         ' When the preference is on, this result replaces the earlier one, so the commit decision
         ' below follows this call.
         bolReturn = New clsDebtorJournalUpdate(typConnection).UpdateJournal(typFMS_DebtorJournal.ID, True, typFMS_DebtorJournal, False)
@@ -167,8 +167,10 @@ Public Class clsDebtorJournal
       'Log Error 
       typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, Exc, MsgBoxStyle.Critical)
 
-      typConnection.dbcConnector.RollbackTransaction()
-      typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, Exc, MsgBoxStyle.Critical)
+      bolReturn = False
+      If bInTransaction = False Then
+        typConnection.dbcConnector.RollbackTransaction()
+      End If
     End Try
     Return bolReturn
   End Function
@@ -210,13 +212,13 @@ Public Class clsDebtorJournal
         strSQL += ", " & .JournalUpdated
         strSQL += ", " & .IsDistributed
         strSQL += ", " & .DebtorID
-        strSQL += ", " & .Amount
+        strSQL += ", " & Convert.ToString(.Amount, System.Globalization.CultureInfo.InvariantCulture)
         strSQL += ", " & typConnection.dbcConnector.Date2SQL(.JournalDate)
         strSQL += ", " & typConnection.dbcConnector.Date2SQL(.DueDate)
         strSQL += ", " & .GLPeriodID
         strSQL += ", " & .StatusID
         strSQL += ", " & .CurrencyID
-        strSQL += ", " & .ExchangeRate
+        strSQL += ", " & Convert.ToString(.ExchangeRate, System.Globalization.CultureInfo.InvariantCulture)
         strSQL += ", " & typConnection.dbcConnector.Str2SQL(.Reference)
         strSQL += " ) "
       End With
@@ -250,13 +252,13 @@ Public Class clsDebtorJournal
         strSQL += " [JournalUpdated] = " & .JournalUpdated & ", "
         strSQL += " [IsDistributed] = " & .IsDistributed & ", "
         strSQL += " [DebtorID] = " & .DebtorID & ", "
-        strSQL += " [Amount] = " & .Amount & ", "
+        strSQL += " [Amount] = " & Convert.ToString(.Amount, System.Globalization.CultureInfo.InvariantCulture) & ", "
         strSQL += " [JournalDate] = " & typConnection.dbcConnector.Date2SQL(.JournalDate) & ", "
         strSQL += " [DueDate] = " & typConnection.dbcConnector.Date2SQL(.DueDate) & ", "
         strSQL += " [StatusID] = " & .StatusID & ", "
         strSQL += " [GLPeriodID] = " & .GLPeriodID & ", "
         strSQL += " [CurrencyID] = " & .CurrencyID & ", "
-        strSQL += " [ExchangeRate] = " & .ExchangeRate & ", "
+        strSQL += " [ExchangeRate] = " & Convert.ToString(.ExchangeRate, System.Globalization.CultureInfo.InvariantCulture) & ", "
         strSQL += " [Reference] = " & typConnection.dbcConnector.Str2SQL(.Reference) & " "
         strSQL += " WHERE "
         strSQL += " [ID] "
