@@ -49,12 +49,9 @@ Public Class clsDebtorJournalDistribution
 
         Try
             'delete old distributions for this journal
-            strSQL = GetSQL_Delete_FMS_DebtorJournalDist(typDebtorJournal.ID, typConnection)
-            ' The old lines are deleted before any insert. If an insert fails later, or
-            ' JournalDistributions is Nothing, the delete has already been sent. Each
-            ' statement goes through its own ExecTransaction call.
-            bExecute = typConnection.dbcConnector.ExecTransaction(strSQL)
-            If bExecute = False Then Return False 'error occured
+            strSQL = GetSQL_Delete_FMS_DebtorJournalDist(typDebtorJournal.ID, typConnection) & vbNewLine
+            ' The delete and all inserts are collected first and sent together through a
+            ' single ExecTransaction call.
 
             'insert new distributions for this journal
             For i = 0 To typDebtorJournal.JournalDistributions.Length - 1
@@ -63,14 +60,11 @@ Public Class clsDebtorJournalDistribution
                     ' ID it held. This changes the caller's objects.
                     .JournalDistributions(i).DebtorJournalID = .ID
                 End With
-                strSQL = GetSQL_Insert_FMS_DebtorJournalDist(typDebtorJournal.JournalDistributions(i), typConnection) & vbNewLine
-
-                bExecute = typConnection.dbcConnector.ExecTransaction(strSQL)
-                ' Stops at the first failed insert and returns False. Lines inserted before it
-                ' are not removed here. With an empty array the result is the result of the
-                ' delete.
-                If bExecute = False Then Exit For 'error occured
+                strSQL = strSQL & GetSQL_Insert_FMS_DebtorJournalDist(typDebtorJournal.JournalDistributions(i), typConnection) & vbNewLine
             Next i
+
+            ' With an empty array only the delete is sent.
+            bExecute = typConnection.dbcConnector.ExecTransaction(strSQL)
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
             bExecute = False
@@ -97,8 +91,8 @@ Public Class clsDebtorJournalDistribution
                 strSQL = strSQL & ", " & .GL_AccountID
                 strSQL = strSQL & ", " & .GL_LocationID
                 strSQL = strSQL & ", " & typConnection.dbcConnector.Str2SQL(.Description)
-                strSQL = strSQL & ", " & .Amount
-                strSQL = strSQL & ", " & .ForeignAmount
+                strSQL = strSQL & ", " & .Amount.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strSQL = strSQL & ", " & .ForeignAmount.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 strSQL = strSQL & ", " & .CurrencyID
 
                 strSQL = strSQL & " ) "
@@ -125,8 +119,8 @@ Public Class clsDebtorJournalDistribution
                 strSQL = strSQL & ", [GL_AccountID] = " & .GL_AccountID
                 strSQL = strSQL & ", [GL_LocationID] = " & .GL_LocationID
                 strSQL = strSQL & ", [Description] = " & typConnection.dbcConnector.Str2SQL(.Description)
-                strSQL = strSQL & ", [Amount] = " & .Amount
-                strSQL = strSQL & ", [ForeignAmount] = " & .ForeignAmount
+                strSQL = strSQL & ", [Amount] = " & .Amount.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strSQL = strSQL & ", [ForeignAmount] = " & .ForeignAmount.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 strSQL = strSQL & ", [CurrencyID] = " & .CurrencyID
                 strSQL = strSQL & " WHERE "
                 strSQL = strSQL & " [ID] "
