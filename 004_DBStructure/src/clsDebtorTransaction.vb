@@ -8,6 +8,7 @@ Imports LANTAVIA.Parameters
 Imports LANTAVIA.Functions
 Imports System.Reflection
 Imports System.Windows
+Imports System.Globalization
 
 ''' <summary>
 ''' Static SQL builders and readers for FMS_DebtorTransaction. Each row carries a running balance
@@ -172,20 +173,20 @@ Public Class clsDebtorTransaction
                 ' TransactionDate is always the server time of the insert. The object's value is
                 ' ignored, and this stamp is what breaks ties between rows on the same RecordDate.
                 sSQL += ", getdate() AS TransactionDate "
-                sSQL += ", " & .TransactionAmount & " AS TransactionAmount"
+                sSQL += ", " & Convert.ToString(.TransactionAmount, CultureInfo.InvariantCulture) & " AS TransactionAmount"
                 sSQL += ", " & typConnection.dbcConnector.Date2SQL(.DueDate) & " AS DueDate"
                 sSQL += ", " & .GLPeriodID & " AS GLPeriodID"
-                sSQL += ", " & .OriginalAmount & " AS OriginalAmount"
+                sSQL += ", " & Convert.ToString(.OriginalAmount, CultureInfo.InvariantCulture) & " AS OriginalAmount"
                 ' The opening balance is the closing balance of the latest row for the same
                 ' document on or before RecordDate (latest TransactionDate wins on ties). ISNULL
                 ' makes the first row of a document open at 0. Example: prior closing 150, amount
                 ' -40 gives opening 150 and closing 110.
-                sSQL += ", ISNULL((SELECT TOP 1 ClosingBalanceAmount FROM FMS_DebtorTransaction WHERE DocumentTypeID = " & .DocumentTypeID & " AND DocumentReferenceID = " & .DocumentReferenceID
+                sSQL += ", ISNULL((SELECT TOP 1 ClosingBalanceAmount FROM FMS_DebtorTransaction WHERE DocumentTypeID = " & .DocumentTypeID & " AND DocumentReferenceID = " & If(sSQL_DocRefID = "", CStr(.DocumentReferenceID), sSQL_DocRefID)
                 sSQL += "    AND RecordDate <= " & typConnection.dbcConnector.Date2SQL(.RecordDate) & " ORDER BY recorddate desc, TransactionDate desc), 0) AS OpeningBalanceAmount "
-                sSQL += ", ISNULL((SELECT TOP 1 ClosingBalanceAmount FROM FMS_DebtorTransaction WHERE DocumentTypeID = " & .DocumentTypeID & " AND DocumentReferenceID = " & .DocumentReferenceID
+                sSQL += ", ISNULL((SELECT TOP 1 ClosingBalanceAmount FROM FMS_DebtorTransaction WHERE DocumentTypeID = " & .DocumentTypeID & " AND DocumentReferenceID = " & If(sSQL_DocRefID = "", CStr(.DocumentReferenceID), sSQL_DocRefID)
                 ' The same lookup is repeated rather than reused, so opening and closing come from
                 ' the same prior row inside one statement.
-                sSQL += "    AND RecordDate <= " & typConnection.dbcConnector.Date2SQL(.RecordDate) & " ORDER BY  recorddate desc, TransactionDate desc), 0) + " & .TransactionAmount & " AS ClosingBalanceAmount "
+                sSQL += "    AND RecordDate <= " & typConnection.dbcConnector.Date2SQL(.RecordDate) & " ORDER BY  recorddate desc, TransactionDate desc), 0) + " & Convert.ToString(.TransactionAmount, CultureInfo.InvariantCulture) & " AS ClosingBalanceAmount "
                 sSQL += ", " & .PaymentTypeID & " AS PaymentTypeID"
                 If sSQL_PaymentRefID = "" Then
                     ' INSERT ... SELECT binds columns by position, so the alias here has no
@@ -236,12 +237,12 @@ Public Class clsDebtorTransaction
                 sSQL += ", [OriginalDate] = " & typConnection.dbcConnector.Date2SQL(.OriginalDate)
                 sSQL += ", [RecordDate] = " & typConnection.dbcConnector.Date2SQL(.RecordDate)
                 sSQL += ", [TransactionDate] = " & typConnection.dbcConnector.Date2SQL(.TransactionDate)
-                sSQL += ", [TransactionAmount] = " & .TransactionAmount
+                sSQL += ", [TransactionAmount] = " & Convert.ToString(.TransactionAmount, CultureInfo.InvariantCulture)
                 sSQL += ", [DueDate] = " & typConnection.dbcConnector.Date2SQL(.DueDate)
                 sSQL += ", [GLPeriodID] = " & .GLPeriodID
-                sSQL += ", [OriginalAmount] = " & .OriginalAmount
-                sSQL += ", [OpeningBalanceAmount] = " & .OpeningBalanceAmount
-                sSQL += ", [ClosingBalanceAmount] = " & .ClosingBalanceAmount
+                sSQL += ", [OriginalAmount] = " & Convert.ToString(.OriginalAmount, CultureInfo.InvariantCulture)
+                sSQL += ", [OpeningBalanceAmount] = " & Convert.ToString(.OpeningBalanceAmount, CultureInfo.InvariantCulture)
+                sSQL += ", [ClosingBalanceAmount] = " & Convert.ToString(.ClosingBalanceAmount, CultureInfo.InvariantCulture)
                 sSQL += ", [PaymentTypeID] = " & .PaymentTypeID
                 sSQL += ", [PaymentReferenceID] = " & .PaymentReferenceID
                 sSQL += ", [GLPeriodID_FullyPaid_Allocated] = " & .GLPeriodID_FullyPaid_Allocated
@@ -560,7 +561,7 @@ Public Class clsDebtorTransaction
 			Dim dtsRecordTypes As DataView
 
 
-			bReturn = True
+			bReturn = False
 			'Get data from Parameters table
             dtsRecordTypes = typConnection.prmParameters.GetParamDataView("DEBTOR_TXN_RECORD_TYPE", True, False)
 			' Sorting and binding on NumField1 gives the list the record-type values that the
@@ -887,7 +888,7 @@ Public Class clsDebtorTransaction
                     Case Else
 
                         If Not IsDBNull(dtsReturn.Tables(0).Rows(0).Item("OpeningBalance")) Then
-                            dclOpeningBalance = Val(dtsReturn.Tables(0).Rows(0).Item("OpeningBalance").ToString)
+                            dclOpeningBalance = CDec(dtsReturn.Tables(0).Rows(0).Item("OpeningBalance"))
                         End If
                 End Select
             End With
