@@ -69,15 +69,15 @@ Public Class clsDebtorYearlyMovement
 
                 strInternalSQLStatement = " UPDATE [FMS_DebtorYearlyMovement] "
                 strInternalSQLStatement &= " SET "
-                strInternalSQLStatement &= "    [YTDCredits] = [YTDCredits] + " & .YTDCredits
-                strInternalSQLStatement &= "   ,[YTDInvoices] = [YTDInvoices] + " & .YTDInvoices
-                strInternalSQLStatement &= "   ,[YTDJournals] = [YTDJournals] + " & .YTDJournals
-                strInternalSQLStatement &= "   ,[YTDReceipts] = [YTDReceipts] + " & .YTDReceipts
-                strInternalSQLStatement &= "   ,[YTDSettlementDiscounts] = [YTDSettlementDiscounts] + " & .YTDSettlementDiscounts
-                strInternalSQLStatement &= "   ,[YTDSales] = [YTDSales] + " & .YTDSales
-                strInternalSQLStatement &= "   ,[YTDAdjustments] = [YTDAdjustments] + " & .YTDAdjustments
-                strInternalSQLStatement &= "   ,[YTDWithholdingTax] = [YTDWithholdingTax] + " & .YTDWithholdingTax
-                strInternalSQLStatement &= "   ,[CurrentBalance] = [CurrentBalance] + " & .CurrentBalance
+                strInternalSQLStatement &= "    [YTDCredits] = [YTDCredits] + " & .YTDCredits.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strInternalSQLStatement &= "   ,[YTDInvoices] = [YTDInvoices] + " & .YTDInvoices.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strInternalSQLStatement &= "   ,[YTDJournals] = [YTDJournals] + " & .YTDJournals.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strInternalSQLStatement &= "   ,[YTDReceipts] = [YTDReceipts] + " & .YTDReceipts.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strInternalSQLStatement &= "   ,[YTDSettlementDiscounts] = [YTDSettlementDiscounts] + " & .YTDSettlementDiscounts.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strInternalSQLStatement &= "   ,[YTDSales] = [YTDSales] + " & .YTDSales.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strInternalSQLStatement &= "   ,[YTDAdjustments] = [YTDAdjustments] + " & .YTDAdjustments.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strInternalSQLStatement &= "   ,[YTDWithholdingTax] = [YTDWithholdingTax] + " & .YTDWithholdingTax.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strInternalSQLStatement &= "   ,[CurrentBalance] = [CurrentBalance] + " & .CurrentBalance.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 strInternalSQLStatement &= " WHERE "
                 strInternalSQLStatement &= " [DebtorID] = " & .DebtorID
                 strInternalSQLStatement &= " AND "
@@ -90,7 +90,7 @@ Public Class clsDebtorYearlyMovement
                 ' later year.
                 strInternalSQLStatement &= " UPDATE [FMS_DebtorYearlyMovement] "
                 strInternalSQLStatement &= " SET "
-                strInternalSQLStatement &= "   [CurrentBalance] = [CurrentBalance] + " & .CurrentBalance
+                strInternalSQLStatement &= "   [CurrentBalance] = [CurrentBalance] + " & .CurrentBalance.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 strInternalSQLStatement &= " FROM "
                 strInternalSQLStatement &= " [FMS_DebtorYearlyMovement] "
                 strInternalSQLStatement &= " INNER JOIN "
