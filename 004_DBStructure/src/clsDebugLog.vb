@@ -168,7 +168,10 @@ Public Class clsDebugLog
         ' A lookup that returns an entry with ID 0 sends the entry to InsertDebugLog; any
         ' other ID updates the row whose ID is the entry's own ID. The lookup result is used
         ' only for this test and its field values are discarded.
-        If GetDebugLog(typDebugLog.ID, typConnection).ID = 0 Then
+        ' When the lookup fails and returns Nothing, the entry's own ID decides instead.
+        Dim typFound As cls_DebugLog = GetDebugLog(typDebugLog.ID, typConnection)
+        If typFound Is Nothing Then typFound = typDebugLog
+        If typFound.ID = 0 Then
             Return InsertDebugLog(typDebugLog, typConnection)
         Else
             Return UpdateDebugLog(typDebugLog, typConnection)
