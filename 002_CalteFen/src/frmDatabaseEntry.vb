@@ -105,7 +105,7 @@ Public Class frmDatabaseEntry
             End If
             ' Val reads only the leading number, so "1433x" passes as 1433 and "abc" or blank
             ' gives 0 and is rejected.
-            If Val(txtPortNo.Text) = 0.0 Then
+            If Val(txtPortNo.Text) = 0.0 Or Val(txtPortNo.Text) > 65535 Then
                 MessageBox.Show("Invalid Client DB Port Number.", "Invalid Port Number.", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 txtPortNo.Focus()
                 Return False
