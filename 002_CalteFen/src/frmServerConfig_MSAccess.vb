@@ -106,7 +106,7 @@ Public Class frmServerConfig_MSAccess
                     Exit Sub
                 End If
 
-                If .ServerPort < 1 Then
+                If .ServerPort < 1 OrElse .ServerPort > 65535 Then
                     MsgBox("Invalid Server Port Number.", MsgBoxStyle.Critical, Me.Text)
                     If Me.txtServerPort.Enabled = True And Me.txtServerPort.Visible = True Then Me.txtServerPort.Focus()
                     Exit Sub
