@@ -64,7 +64,12 @@ Public Class ServerConfigTests
             End Sub)
         fdrDriver.Click(frmConfig, "btnAdd",
             Sub(frmEntry)
-                FormDriver.SetText(frmEntry, "txtDatabaseCode", "a", "txtDatabaseName", "DB_B")
+                FormDriver.SetText(frmEntry, "txtDatabaseName", "DB_B")
+                FormDriver.Ctl(Of Button)(frmEntry, "btnSave").PerformClick()
+            End Sub,
+            fdrDriver.CloseBox,
+            Sub(frmEntry)
+                FormDriver.SetText(frmEntry, "txtDatabaseCode", "a")
                 FormDriver.Ctl(Of Button)(frmEntry, "btnSave").PerformClick()
             End Sub,
             fdrDriver.CloseBox,
@@ -72,6 +77,7 @@ Public Class ServerConfigTests
                 FormDriver.SetText(frmEntry, "txtDatabaseCode", "B")
                 FormDriver.Ctl(Of Button)(frmEntry, "btnSave").PerformClick()
             End Sub)
+        Assert.Contains("If multiple databases are entered then a unique code must be given.", fdrDriver.Messages)
         Assert.Contains("Database Codes must be unique, this code has been used before, please change it.", fdrDriver.Messages)
 
         fdrDriver.Click(frmConfig, "btnSave", fdrDriver.CloseBox)
