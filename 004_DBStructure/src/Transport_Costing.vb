@@ -1,5 +1,5 @@
 ''' <summary>
-''' The built-in manifest (transport) costing module that clsDynamicPricing.GetDynamicCosting_Manifest builds when no pricing library supplies a TRANSPORT_COSTING type. clsCostingInstance keeps one and hands it the caller's connection.
+''' The built-in manifest (transport) costing module that clsDynamicPricing.GetDynamicCosting_Manifest builds when no pricing library supplies a TRANSPORT_COSTING type. clsCostingInstance keeps the first one and builds each later caller one on its own connection.
 ''' </summary>
 Public Class Transport_Costing
 
