@@ -1,5 +1,5 @@
 ''' <summary>
-''' The built-in warehouse service rate pricing module that clsDynamicPricing.GetDynamicPricing_WMS_ServiceRate_Pricing builds when no pricing library supplies its type. clsCostingInstance keeps one and hands it the caller's connection.
+''' The built-in warehouse service rate pricing module that clsDynamicPricing.GetDynamicPricing_WMS_ServiceRate_Pricing builds when no pricing library supplies its type. clsCostingInstance keeps the first one and builds each later caller one on its own connection.
 ''' </summary>
 Public Class WMS_ServiceRate_Pricing
 
