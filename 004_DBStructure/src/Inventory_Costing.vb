@@ -1,5 +1,5 @@
 ''' <summary>
-''' The built-in inventory costing module that clsDynamicPricing.GetDynamicCosting_Inventory builds when no pricing library supplies an INVENTORY_COSTING type. clsCostingInstance keeps one and hands it the caller's connection.
+''' The built-in inventory costing module that clsDynamicPricing.GetDynamicCosting_Inventory builds when no pricing library supplies an INVENTORY_COSTING type. clsCostingInstance keeps the first one and builds each later caller one on its own connection.
 ''' </summary>
 Public Class Inventory_Costing
 
