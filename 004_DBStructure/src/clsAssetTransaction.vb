@@ -130,18 +130,18 @@ Public Class clsAssetTransaction
                 sSQL &= ", " & .GLLocationID
                 sSQL &= ", " & .GLAccountID
                 sSQL &= ", " & typConnection.dbcConnector.Date2SQL(.PurchaseDate)
-                sSQL &= ", " & .PurchaseCost
-                sSQL &= ", " & .ResidualValue
+                sSQL &= ", " & .PurchaseCost.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL &= ", " & .ResidualValue.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL &= ", " & .BookDeprMethodID
-                sSQL &= ", " & .BookDeprRate
+                sSQL &= ", " & .BookDeprRate.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL &= ", " & typConnection.dbcConnector.Date2SQL(.BookDeprStartDate)
                 sSQL &= ", " & typConnection.dbcConnector.Date2SQL(.BookDeprEndDate)
-                sSQL &= ", " & .BookDeprInitial
+                sSQL &= ", " & .BookDeprInitial.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL &= ", " & .TaxDeprMethodID
-                sSQL &= ", " & .TaxDeprRate
+                sSQL &= ", " & .TaxDeprRate.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL &= ", " & typConnection.dbcConnector.Date2SQL(.TaxDeprStartDate)
                 sSQL &= ", " & typConnection.dbcConnector.Date2SQL(.TaxDeprEndDate)
-                sSQL &= ", " & .TaxDeprInitial
+                sSQL &= ", " & .TaxDeprInitial.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL &= ", " & .LastUserID
                 sSQL &= " ) "
             End With
