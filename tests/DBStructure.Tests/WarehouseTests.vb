@@ -132,6 +132,20 @@ Public Class WarehouseTests
         Assert.Equal("", gchlHandler.GetMessageHistory())
     End Sub
 
+    <Fact>
+    Public Sub AWarehouseWithAGeocodedAddressIsSaved_UnderACommaDecimalCulture()
+        Dim typWarehouse As New cls_WMS_Warehouse With {.Code = "WH2", .Description = "Second warehouse",
+            .Address = New cls_Address With {.Address = "1 Main St", .Suburb = "Town", .Latitude = -33.8688D, .Longitude = 151.2093D}}
+        Dim culSaved As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.True(DBStructure.clsWarehouse.InsertWarehouse(typWarehouse, gtypConnection), gchlHandler.GetMessageHistory())
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culSaved
+        End Try
+        Assert.Equal({"-33.8688|151.2093"}, ReadLines("SELECT [Latitude], [Longitude] FROM [Address] WHERE [ID] = @ID", "|", New Hashtable From {{"@ID", typWarehouse.AddressID}}))
+    End Sub
+
     ''' <summary>What the handler and the database reported, for a failed step.</summary>
     Private Shared Function Why() As String
         Return gchlHandler.GetMessageHistory() & " " & gtypConnection.dbcConnector.GetErrorException?.Message
