@@ -157,10 +157,8 @@ Public Class clsPreDeliveryConfirmation
             End If
 
             ' Notes are added only when they are not empty and differ from _OriginalNotes, so
-            ' saving an unchanged line does not prepend the same notes again. When line copying is
-            ' off, notes alone are never written and the method returns True here.
+            ' saving an unchanged line does not prepend the same notes again.
             If _ynCopyInstructions = YesNoType.Yes And typLine.Notes <> "" And typLine.Notes <> typLine._OriginalNotes Then
-                If _ynCopyPreDelLines <> YesNoType.Yes Then Return True
                 If sInstructions <> "" Then sInstructions &= " + "
                 sInstructions &= typConnection.dbcConnector.Str2SQL(typLine.Notes & vbNewLine)
             End If
