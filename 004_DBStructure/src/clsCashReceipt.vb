@@ -45,7 +45,7 @@ Public Class clsCashReceipt
         For Each typLine As cls_FMS_CashReceiptsLines In typCashReceipt.Details
             If typLine Is Nothing Then Continue For
             sSQL &= " INSERT INTO [FMS_CashReceiptsLines] ([CashReceiptsHeaderID], [DocRefTypeID], [DocRefID], [AmountPaid], [DiscountAllowed], [Adjustments], [WithholdingTaxAmount]) VALUES ("
-            sSQL &= sSQL_HeaderID & ", " & typLine.DocRefTypeID & ", " & typLine.DocRefID & ", " & CStr(typLine.AmountPaid) & ", " & CStr(typLine.DiscountAllowed) & ", " & CStr(typLine.Adjustments) & ", " & CStr(typLine.WithholdingTaxAmount) & ") " & vbNewLine
+            sSQL &= sSQL_HeaderID & ", " & typLine.DocRefTypeID & ", " & typLine.DocRefID & ", " & typLine.AmountPaid.ToString(Globalization.CultureInfo.InvariantCulture) & ", " & typLine.DiscountAllowed.ToString(Globalization.CultureInfo.InvariantCulture) & ", " & typLine.Adjustments.ToString(Globalization.CultureInfo.InvariantCulture) & ", " & typLine.WithholdingTaxAmount.ToString(Globalization.CultureInfo.InvariantCulture) & ") " & vbNewLine
         Next
         Return sSQL
     End Function
