@@ -1798,7 +1798,7 @@ Public Class clsDebtor
             ' A relative update, so postings add to the stored balance instead of overwriting it.
             ' A negative amount lowers it: 100 plus -25.5 gives 74.5. The trailing newline lets
             ' several of these be put into one batch; the caller runs the SQL.
-            sSQL = sSQL & " [CurrentBalance] = [CurrentBalance] + " & dAmountToBeAdded & " "
+            sSQL = sSQL & " [CurrentBalance] = [CurrentBalance] + " & dAmountToBeAdded.ToString(Globalization.CultureInfo.InvariantCulture) & " "
             sSQL = sSQL & " WHERE "
             sSQL = sSQL & " [ID] = " & lDebtorID & " " & vbNewLine
 
