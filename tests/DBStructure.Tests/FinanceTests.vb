@@ -206,6 +206,25 @@ Public Class FinanceTests
     End Sub
 
     <Fact>
+    Public Sub CashReceipt_WithCents_IsEnteredUnderACommaDecimalCulture()
+        StartWithNewDatabase("FinanceCashReceiptCultureTest")
+        Dim lDebtorID As Long = AddDebtor("C410", "Harbour Supplies")
+
+        Dim typReceipt As New cls_FMS_CashReceiptsHeader With {.CustomerID = lDebtorID, .ReceiptDate = #12/14/2026#, .TotalAmount = 110.5D, .UnAllocatedCash = 110.5D, .PaymentReference = "EFT 5522",
+            .Details = {New cls_FMS_CashReceiptsLines With {.DocRefTypeID = DBStructure.clsParamVar.GetID(gtypConnection, "DOCUMENT_REF_TYPE", eDocumentReferenceType.UnAllocatedCash), .AmountPaid = 110.5D}}}
+        Dim culSaved As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.True(DBStructure.clsCommonFunctions.CompleteTransaction(gtypConnection, DBStructure.clsCashReceipt.GetSQL_InsertCashReceipt(typReceipt, True, 2, gtypConnection, False)), gchlHandler.GetMessageHistory())
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culSaved
+        End Try
+
+        Assert.Equal({"110.5|110.5", "110.5"}, {ReadLines("SELECT [TotalAmount], [UnallocatedCash] FROM [FMS_CashReceiptsHeader]")(0), ReadLines("SELECT [AmountPaid] FROM [FMS_CashReceiptsLines]")(0)})
+        Assert.Equal(-110.5D, CDec(Scalar("SELECT [CurrentBalance] FROM [Debtor] WHERE [ID] = @ID", New Hashtable From {{"@ID", lDebtorID}})))
+    End Sub
+
+    <Fact>
     Public Sub DebtorJournal_IsEnteredAndPostedToTheDebtor()
         StartWithNewDatabase("FinanceDebtorJournalTest")
         Dim lDebtorID As Long = AddDebtor("C500", "Ridge Logistics")
