@@ -352,8 +352,11 @@ Public Class PricingTests
         ' The user's screen lists the seeded fields users may set and saves them the same way.
         Dim frmUser As DBStructure.frmClientPreferencesUser = Open(Of DBStructure.frmClientPreferencesUser)("mnuclientpreferencesuser_edit")
         Assert.Equal({"Yes", "No"}, {Box(frmUser, "txtDefault_SHOW_PRICING_COMMENTS").Text, Box(frmUser, "txtDefault_SHOW_PRICES_INCLUDING_GST").Text})
+        ' What the screens read of a preference follows the user's save at once.
+        Assert.Equal(YesNoType.No, DBStructure.clsClientPreferences.GetClientPrefYesNo("SHOW_PRICES_INCLUDING_GST", gtypConnection))
         Box(frmUser, "txtDefault_SHOW_PRICES_INCLUDING_GST").PopulateDetails(lYesID)
         Assert.Contains("The record has been saved.", Click(frmUser, "btnSave"))
+        Assert.Equal(YesNoType.Yes, DBStructure.clsClientPreferences.GetClientPrefYesNo("SHOW_PRICES_INCLUDING_GST", gtypConnection))
 
         Dim frmValues As DBStructure.frmClientPrefValuesListing = Open(Of DBStructure.frmClientPrefValuesListing)("mnuclientprefvalues_listing")
         Assert.Contains("SHOW_PRICES_INCLUDING_GST|PRICING|Show price level prices including tax|Yes|Yes", Shown(frmValues, "dgListing"))
