@@ -334,6 +334,23 @@ Public Class TransportTests
     End Sub
 
     <Fact>
+    Public Sub TypedReference_IsKept_WhenTheNumberIsTheDefaultReference()
+        StartOnNewDatabase("TransportReferenceTest")
+        SetUpCustomerAndCarrier()
+        Dim typConsignment As New cls_TMS_Consignment With {.Consignment_Date = Today, .PickupDate = Today, .DeliveryDate = Today.AddDays(1), .DebtorID = 1, .SenderName = "Sender", .ReceiverName = "Receiver",
+                                                            .SenderAddress = New cls_Address With {.Address = "1 George St", .Suburb = "Sydney", .Postcode = "2000"},
+                                                            .ReceiverAddress = New cls_Address With {.Address = "1 Collins St", .Suburb = "Melbourne", .Postcode = "3000"},
+                                                            .SenderAreaID = 1, .ReceiverAreaID = 2, .EnteredByID = gchlHandler.UserID, .DateEntered = Now, .LastUserID = gchlHandler.UserID, .LastUpdated = Now,
+                                                            .Consignment_Reference = "PO-77", ._DefaultReference = True,
+                                                            .ConsignmentLines = {New cls_TMS_ConsignmentLine With {.LineNumber = "1", .Description = "Cartons", .Items = 3, .Weight = 40}}}
+        clsConsignment.PopulateAreaDepots(typConsignment, gtypConnection, False)
+        Assert.True(clsConsignment.InsertConsignment(typConsignment, gtypConnection))
+
+        ' The saved consignment and the booking in hand both keep the reference the user typed.
+        Assert.Equal({"PO-77", "PO-77"}, {typConsignment.Consignment_Reference, clsConsignment.GetConsignment(typConsignment.ID, gtypConnection, False, True).Consignment_Reference})
+    End Sub
+
+    <Fact>
     Public Sub ProofOfPickup_IsRecorded_AndOneWithoutItsReasonNoteIsRefused()
         StartOnNewDatabase("TransportPOPTest")
         SetUpCustomerAndCarrier()
