@@ -189,12 +189,13 @@ Public Class clsEventScanningPhotos
     ''' </summary>
     Public Sub ProcessPDAEventScanningPhotoQueue(ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars)
         Dim bOK As Boolean = False
+        Dim iCurrentUserID As Long
         Try
             Dim sSQL As String = ""
             Dim dtsDataset As DataSet
             ' Kept because rows switch the handler's UserID to the row's user. It is put back
-            ' after the loop.
-            Dim iCurrentUserID As Long = typConnection.chlHandler.UserID
+            ' at every exit.
+            iCurrentUserID = typConnection.chlHandler.UserID
 
             Dim sLastUserID As String = 0
 
@@ -279,6 +280,7 @@ Public Class clsEventScanningPhotos
                         If Not Directory.Exists(sDirectoryPath) Then
                             If Not Directory.CreateDirectory(sDirectoryPath).Exists Then
                                 'Cannot create directory. no need to do anything. 
+                                typConnection.dbcConnector.RollbackTransaction()
                                 Exit Sub
                             End If
                         End If
@@ -291,7 +293,9 @@ Public Class clsEventScanningPhotos
                             Using stream As Stream = New MemoryStream(fileBinaryContent)
                                 ' Save with only a path keeps the decoded image's own format, so
                                 ' the .jpeg suffix does not choose the encoder.
-                                System.Drawing.Image.FromStream(stream).Save(serverFileName)
+                                Using imgPhoto As System.Drawing.Image = System.Drawing.Image.FromStream(stream)
+                                    imgPhoto.Save(serverFileName)
+                                End Using
                             End Using
 
                         End If
@@ -336,6 +340,8 @@ Public Class clsEventScanningPhotos
             typConnection.chlHandler.UserID = iCurrentUserID
 
         Catch ex As Exception
+            ' A row's open transaction is rolled back, so the row stays queued for the next run.
+            If typConnection IsNot Nothing AndAlso typConnection.dbcConnector IsNot Nothing AndAlso typConnection.dbcConnector.IsInTransaction Then typConnection.dbcConnector.RollbackTransaction()
             ' With no handler to report through, writes to the Windows Application event log under
             ' source "LANTAVIA", registering that source on first use.
             If typConnection Is Nothing OrElse typConnection.chlHandler Is Nothing Then
@@ -357,6 +363,9 @@ Public Class clsEventScanningPhotos
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
             End If
         Finally
+            If typConnection IsNot Nothing AndAlso typConnection.chlHandler IsNot Nothing Then
+                typConnection.chlHandler.UserID = iCurrentUserID
+            End If
             RaiseEvent ProcessingComplete(Me, New EventArgs())
         End Try
     End Sub
