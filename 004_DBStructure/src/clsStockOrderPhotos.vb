@@ -255,9 +255,10 @@ Public Class clsStockOrderPhotos
                         Dim picBytes As Byte() = TryCast(row("PhotoData"), Byte())
 
                         ' The folder is created on first use. If it still does not exist, the
-                        ' run stops with the transaction left open.
+                        ' row is rolled back and the run stops.
                         If Not Directory.Exists(PhotoDirectory) Then
                             If Not Directory.CreateDirectory(PhotoDirectory).Exists Then
+                                typConnection.dbcConnector.RollbackTransaction()
                                 Exit Sub
                             End If
                         End If
@@ -274,8 +275,9 @@ Public Class clsStockOrderPhotos
                                 ' keeps the image's own format when an encoder exists,
                                 ' otherwise it writes PNG, so the ".jpeg" extension does not
                                 ' decide the encoding.
-                                Dim Photo As Image = Image.FromStream(ms)
-                                Photo.Save(Path)
+                                Using Photo As Image = Image.FromStream(ms)
+                                    Photo.Save(Path)
+                                End Using
                             End Using
                         End If
 
@@ -324,6 +326,8 @@ Public Class clsStockOrderPhotos
             typConnection.chlHandler.UserID = lCurrentUserID
 
         Catch ex As Exception
+            ' A row's open transaction is rolled back, so the row stays for the next run.
+            If typConnection IsNot Nothing AndAlso typConnection.dbcConnector IsNot Nothing AndAlso typConnection.dbcConnector.IsInTransaction Then typConnection.dbcConnector.RollbackTransaction()
 
             ' Without a handler the error cannot be shown, so it goes to the Windows
             ' Application event log under the source "LANTAVIA". The source is registered on first
@@ -351,6 +355,11 @@ Public Class clsStockOrderPhotos
 
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
 
+        Finally
+            ' The caller's user is put back at every exit, not only after the loop.
+            If typConnection IsNot Nothing AndAlso typConnection.chlHandler IsNot Nothing Then
+                typConnection.chlHandler.UserID = lCurrentUserID
+            End If
         End Try
 
     End Sub
