@@ -4,7 +4,8 @@ Imports LANTAVIA.Enums
 ''' <summary>
 ''' Messaging through the client's connection: a document template queued in the e-mail
 ''' log for a debtor, then made into the debtor's e-mail as the server's mail pass does; a
-''' consignment event made into a notification for the debtor's event set-up.
+''' consignment event made into a notification for the debtor's event set-up, and for one set-up
+''' that names both the debtor and a sender/receiver, one recipient each.
 ''' </summary>
 Public Class MessagingTests
 
@@ -133,6 +134,19 @@ Public Class MessagingTests
             ' Both preferences on: the event's notification is enabled, and the notification run sends it.
             Assert.Equal(1, DBStructure.clsProcessNotification.ProcessNotifications(gtypConnection).NotificationsProcessed)
         End With
+    End Sub
+
+    <Fact>
+    Public Sub ConsignmentEvent_BecomesOneFolderRecipientForTheDebtor_AndOneForTheSenderReceiver_OfTheSetUp()
+        ' A folder set-up naming both the debtor and a sender/receiver.
+        Dim lTypeIDs As Long() = AddConsignmentEventTypes("SELECT [ID] AS [DebtorID], %ConsignmentID% AS [ConsignmentID] FROM [Debtor] WHERE [DebtorNo] = 'D100'", "FOLDER", eNotificationDeliveryType.File, "PDF", eNotificationDataType.PDF)
+        Insert("INSERT INTO [EventSetup] ([DebtorID], [SenderReceiverID], [EventTypeID], [DataTypeID], [DeliveryTypeID], [FileLocation]) VALUES (@Debtor, 7, @EventType, @DataType, @DeliveryType, 'out')",
+               New Hashtable From {{"@Debtor", _lDebtorID}, {"@EventType", lTypeIDs(0)}, {"@DataType", lTypeIDs(2)}, {"@DeliveryType", lTypeIDs(1)}})
+        Assert.True(DBStructure.clsEvent.CreateConsignmentEvent(eEventType.ConsignmentCreated, 42, 0, 0, Guid.NewGuid, gtypConnection))
+
+        Assert.Equal(1, DBStructure.clsCreateNotification.CreateNotifications(gtypConnection).NotificationsCreated)
+        ' One recipient each, both with the set-up's folder.
+        Assert.Equal({"0|7|out", _lDebtorID & "|0|out"}, ReadLines("SELECT [DebtorID], [SenderReceiverID], [FileLocation] FROM [NotificationRecipient] WHERE [NotificationID] = (SELECT [ID] FROM [Notification]) ORDER BY [DebtorID]"))
     End Sub
 
     ''' <summary>
