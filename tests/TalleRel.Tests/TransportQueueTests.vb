@@ -327,6 +327,22 @@ Public Class TransportQueueTests
     End Sub
 
     <Fact>
+    Public Sub ConsignmentPhotosQueue_KeepsAPhotoItCannotRead_AndLeavesNoTransactionOpen()
+        Dim bytPhoto As Byte() = Nothing
+        PhotoFolder("CONSIGNMENT_PHOTO", bytPhoto)
+        Assert.True(Connection.dbcConnector.ExecSQL("INSERT INTO [PDA_ConsignmentPhotoQueue] ([PDAUID], [ConsignmentID], [FileName], [FileContent], [LastUserID]) VALUES ('PH2', 0, 'CN_PHOTO_2', @Bytes, 1)",
+                                                    New Hashtable From {{"@Bytes", New Byte() {1, 2, 3}}}))
+
+        ' The queue's run as the server's task starts it, here on the client's connection.
+        Call New clsConsignmentPhotos().ProcessPDAConsignmentPhotoQueue(Connection)
+
+        ' The row waits for the next run, and the connection is left with no transaction open.
+        Assert.False(Connection.dbcConnector.IsInTransaction)
+        Assert.Equal(1, ServerTests.RowCount("SELECT * FROM [PDA_ConsignmentPhotoQueue] WHERE [PDAUID] = 'PH2'"))
+        Assert.True(Connection.dbcConnector.ExecSQL("DELETE FROM [PDA_ConsignmentPhotoQueue] WHERE [PDAUID] = 'PH2'"))
+    End Sub
+
+    <Fact>
     Public Sub EventPhotosQueue_FilesAPhotoTakenWithAnItemsDeliveryScan()
         Dim typManifest As cls_TMS_Manifest = Nothing
         Dim typConsignment As cls_TMS_Consignment = BookOntoManifest(e_ManifestType.Delivery, typManifest)
