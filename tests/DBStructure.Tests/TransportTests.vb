@@ -11,7 +11,8 @@ Imports LANTAVIA.Enums
 ''' A manifest goes in transit, arrives and is completed; an item not delivered goes back in
 ''' transit; a customer order's consignment waits for its receiver's confirmation; a booking
 ''' reference and a carrier's paid postage are read back; a proof of pickup is recorded, and one
-''' without its reason note refused.
+''' without its reason note refused; a charge of a container booked with its consignment stays on
+''' that container.
 ''' </summary>
 Public Class TransportTests
 
@@ -157,6 +158,24 @@ Public Class TransportTests
         Assert.Equal(20D, clsConsignmentCost.GetTMS_ConsignmentCost(typConsignment.ID, False, gtypConnection).SubContractorCost)
         Dim sMessages As String = gchlHandler.GetMessageHistory()
         Assert.True(sMessages = "", sMessages)
+    End Sub
+
+    <Fact>
+    Public Sub ConsignmentBookedWithANewContainer_KeepsTheContainersChargeOnIt()
+        StartOnNewDatabase("TransportContainerTest")
+        SetUpCustomerAndCarrier()
+        ' A container line not yet saved (its ID a negative stand-in) and a charge of that container.
+        Dim typConsignment As New cls_TMS_Consignment With {.Consignment_Date = Today, .PickupDate = Today, .DeliveryDate = Today.AddDays(1), .DebtorID = 1, .SenderName = "Sender", .ReceiverName = "Receiver",
+                                                            .SenderAddress = New cls_Address With {.Address = "1 George St", .Suburb = "Sydney", .Postcode = "2000"},
+                                                            .ReceiverAddress = New cls_Address With {.Address = "1 Collins St", .Suburb = "Melbourne", .Postcode = "3000"},
+                                                            .SenderAreaID = 1, .ReceiverAreaID = 2, .EnteredByID = gchlHandler.UserID, .DateEntered = Now, .LastUserID = gchlHandler.UserID, .LastUpdated = Now,
+                                                            .ConsignmentLines = {New cls_TMS_ConsignmentLine With {.LineNumber = "1", .Description = "Container", .Items = 1, .Weight = 2000}},
+                                                            .ContainerLines = New List(Of cls_TMS_ConsignmentContainer) From {New cls_TMS_ConsignmentContainer With {.ID = -1}},
+                                                            .ExtraChargeLines = {New cls_TMS_ConsignmentExtraCharges With {.Description = "Container wash", .Quantity = 1, .FixedAmount = 25, .Total = 25, .ConsignmentContainerID = -1}}}
+        clsConsignment.PopulateAreaDepots(typConsignment, gtypConnection, False)
+        Assert.True(clsConsignment.InsertConsignment(typConsignment, gtypConnection))
+
+        Assert.Equal(Scalar("SELECT [ID] FROM [TMS_ConsignmentContainer]"), Scalar("SELECT [ConsignmentContainerID] FROM [TMS_ConsignmentExtraCharges]"))
     End Sub
 
     <Fact>
