@@ -21,6 +21,19 @@ Public Class GeneralLedgerTests
             Next
             Dim sSQL As String = DBStructure.clsCreditorInvoiceDistribution.GetSQL_FMS_CreditorInvoiceDist(1, gtypConnection, True)
             Assert.Equal({"Freight", "Trade creditor elsewhere"}, .GetDataSet(sSQL).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r("Description").ToString))
+
+            ' Trade creditors by creditor group switched on, the invoice's creditor in a group with
+            ' a trade creditor account of its own: that line is left out beside the client's.
+            Assert.True(.ExecSQL("INSERT INTO [ClientPreferences] ([FieldName], [DefaultID]) SELECT 'TRADECREDITOR_BY_CREDGROUP', [ID] FROM [Param] WHERE [Param] = 'YESNO' AND [Code] = 'Yes'"))
+            DBStructure.clsDefaultValueVar.ResetGroup(gtypConnection, "CREDITOR")
+            Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description]) VALUES ('CREDITOR_GROUP', 'CARRIERS', 'Carriers')"))
+            Dim lGroupID As Long = .Identity
+            Assert.True(.ExecSQL("INSERT INTO [FMS_GL_ControlAccount] ([Code], [KeyID], [GL_AccountID], [GL_LocationID]) VALUES ('TRADE_CREDITOR_CREDGROUP', @GroupID, 9, 3)", New Hashtable From {{"@GroupID", lGroupID}}))
+            Assert.True(.ExecSQL("INSERT INTO [Creditor] ([Code], [Name], [CreditorGroupID]) VALUES ('S100', 'Linehaul Partners', @GroupID)", New Hashtable From {{"@GroupID", lGroupID}}))
+            Assert.True(.ExecSQL("INSERT INTO [FMS_CreditorInvoice] ([CreditorID]) VALUES (@CreditorID)", New Hashtable From {{"@CreditorID", .Identity}}))
+            Assert.True(.ExecSQL("INSERT INTO [FMS_CreditorInvoiceDist] ([CreditorInvoiceID], [GL_AccountID], [GL_LocationID], [Description]) VALUES (1, 9, 3, 'Group trade creditor')"))
+            sSQL = DBStructure.clsCreditorInvoiceDistribution.GetSQL_FMS_CreditorInvoiceDist(1, gtypConnection, True)
+            Assert.Equal({"Freight", "Trade creditor elsewhere"}, .GetDataSet(sSQL).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r("Description").ToString))
         End With
     End Sub
 
