@@ -33,14 +33,14 @@ Public Class clsDebtorMonthlyMovement
                 strInternalSQLStatement &= " ( "
                 strInternalSQLStatement &= "  " & .DebtorID
                 strInternalSQLStatement &= ", " & .GLPeriodID
-                strInternalSQLStatement &= ", " & .MTDInvoices
-                strInternalSQLStatement &= ", " & .MTDCredits
-                strInternalSQLStatement &= ", " & .MTDSettlementDiscounts
-                strInternalSQLStatement &= ", " & .MTDReceipts
-                strInternalSQLStatement &= ", " & .MTDJournals
-                strInternalSQLStatement &= ", " & .MTDSales
-                strInternalSQLStatement &= ", " & .MTDAdjustments
-                strInternalSQLStatement &= ", " & .MTDWithholdingTax
+                strInternalSQLStatement &= ", " & .MTDInvoices.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strInternalSQLStatement &= ", " & .MTDCredits.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strInternalSQLStatement &= ", " & .MTDSettlementDiscounts.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strInternalSQLStatement &= ", " & .MTDReceipts.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strInternalSQLStatement &= ", " & .MTDJournals.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strInternalSQLStatement &= ", " & .MTDSales.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strInternalSQLStatement &= ", " & .MTDAdjustments.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strInternalSQLStatement &= ", " & .MTDWithholdingTax.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 strInternalSQLStatement &= ", " & .CurrencyID
                 strInternalSQLStatement &= " ) "
             End With
@@ -67,14 +67,14 @@ Public Class clsDebtorMonthlyMovement
 
                 strInternalSQLStatement = " UPDATE [FMS_DebtorMonthlyMovement] "
                 strInternalSQLStatement &= " SET "
-                strInternalSQLStatement &= "    [MTDCredits] = [MTDCredits] + " & .MTDCredits
-                strInternalSQLStatement &= "   ,[MTDInvoices] = [MTDInvoices] + " & .MTDInvoices
-                strInternalSQLStatement &= "   ,[MTDJournals] = [MTDJournals] + " & .MTDJournals
-                strInternalSQLStatement &= "   ,[MTDReceipts] = [MTDReceipts] + " & .MTDReceipts
-                strInternalSQLStatement &= "   ,[MTDSettlementDiscounts] = [MTDSettlementDiscounts] + " & .MTDSettlementDiscounts
-                strInternalSQLStatement &= "   ,[MTDSales] = [MTDSales] + " & .MTDSales
-                strInternalSQLStatement &= "   ,[MTDAdjustments] = [MTDAdjustments] + " & .MTDAdjustments
-                strInternalSQLStatement &= "   ,[MTDWithholdingTax] = [MTDWithholdingTax] + " & .MTDWithholdingTax
+                strInternalSQLStatement &= "    [MTDCredits] = [MTDCredits] + " & .MTDCredits.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strInternalSQLStatement &= "   ,[MTDInvoices] = [MTDInvoices] + " & .MTDInvoices.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strInternalSQLStatement &= "   ,[MTDJournals] = [MTDJournals] + " & .MTDJournals.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strInternalSQLStatement &= "   ,[MTDReceipts] = [MTDReceipts] + " & .MTDReceipts.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strInternalSQLStatement &= "   ,[MTDSettlementDiscounts] = [MTDSettlementDiscounts] + " & .MTDSettlementDiscounts.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strInternalSQLStatement &= "   ,[MTDSales] = [MTDSales] + " & .MTDSales.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strInternalSQLStatement &= "   ,[MTDAdjustments] = [MTDAdjustments] + " & .MTDAdjustments.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strInternalSQLStatement &= "   ,[MTDWithholdingTax] = [MTDWithholdingTax] + " & .MTDWithholdingTax.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 ' This key must match GetSQL_GetMonthlyMovementID, so the IF EXISTS check in the
                 ' save and this update test the same row.
                 strInternalSQLStatement &= " WHERE "
