@@ -248,6 +248,29 @@ Public Class FinanceTests
     End Sub
 
     <Fact>
+    Public Sub DebtorJournal_WithCents_IsPostedToTheDebtor_UnderACommaDecimalCulture()
+        StartWithNewDatabase("FinanceDebtorJournalCommaTest")
+        Dim lDebtorID As Long = AddDebtor("C510", "Harbour Freight")
+
+        Dim culSaved As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Dim typJournal As New cls_FMS_DebtorJournal With {.DebtorID = lDebtorID, .JournalDate = #12/16/2026#, .Amount = -25.5, .Reference = "Damaged carton",
+                .StatusID = DBStructure.clsJournalStatus.JournalStatusID(eJournalStatus.Entered, gtypConnection),
+                .JournalDistributions = {New cls_FMS_DebtorJournalDist With {.GL_AccountID = 2, .GL_LocationID = 1, .Amount = 25.5}}}
+            Assert.True(DBStructure.clsDebtorJournal.InsertFMS_DebtorJournal(typJournal, gtypConnection), gchlHandler.GetMessageHistory())
+            Dim dtbJournals As New DataTable
+            dtbJournals.Columns.Add("ID", GetType(Long))
+            dtbJournals.Rows.Add(typJournal.ID)
+            Assert.True(DBStructure.clsDebtorJournalUpdate.GenerateJournalUpdate(dtbJournals, gtypConnection), gchlHandler.GetMessageHistory())
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culSaved
+        End Try
+
+        Assert.Equal({"-25.5|25.5|-25.5|-25.5|-25.5"}, ReadLines("SELECT [FMS_DebtorJournal].[Amount], [FMS_DebtorJournalDist].[Amount], [TransactionAmount], [YTDJournals], [Debtor].[CurrentBalance] FROM [FMS_DebtorJournal], [FMS_DebtorJournalDist], [FMS_DebtorTransaction], [FMS_DebtorYearlyMovement], [Debtor]"))
+    End Sub
+
+    <Fact>
     Public Sub BankReconciliation_IsSavedWithItsLines_ResavedWithNewOnes_AndRefusedWithoutItsStatementNo()
         StartWithNewDatabase("FinanceBankRecTest")
         DBStructure.clsBankRecVariables.Initialised = False
