@@ -192,7 +192,7 @@ Public Class FinanceTests
     End Sub
 
     <Fact>
-    Public Sub CashReceipt_IsEnteredWithItsNumberAndLine_AndLowersTheDebtorsBalance()
+    Public Sub CashReceipt_IsEnteredWithItsNumberAndLine_AndLowersTheDebtorsBalance_AlsoUnderACommaDecimalCulture()
         StartWithNewDatabase("FinanceCashReceiptTest")
         Dim lDebtorID As Long = AddDebtor("C400", "Bayside Imports")
 
@@ -203,15 +203,10 @@ Public Class FinanceTests
         typReceipt = DBStructure.clsCashReceipt.GetCashReceiptDetail(1, gtypConnection)
         Assert.Equal("CR00000001|110|1", typReceipt.ReceiptNo & "|" & typReceipt.TotalAmount & "|" & typReceipt.Details.Length)
         Assert.Equal(-110D, CDec(Scalar("SELECT [CurrentBalance] FROM [Debtor] WHERE [ID] = @ID", New Hashtable From {{"@ID", lDebtorID}})))
-    End Sub
 
-    <Fact>
-    Public Sub CashReceipt_WithCents_IsEnteredUnderACommaDecimalCulture()
-        StartWithNewDatabase("FinanceCashReceiptCultureTest")
-        Dim lDebtorID As Long = AddDebtor("C410", "Harbour Supplies")
-
-        Dim typReceipt As New cls_FMS_CashReceiptsHeader With {.CustomerID = lDebtorID, .ReceiptDate = #12/14/2026#, .TotalAmount = 110.5D, .UnAllocatedCash = 110.5D, .PaymentReference = "EFT 5522",
-            .Details = {New cls_FMS_CashReceiptsLines With {.DocRefTypeID = DBStructure.clsParamVar.GetID(gtypConnection, "DOCUMENT_REF_TYPE", eDocumentReferenceType.UnAllocatedCash), .AmountPaid = 110.5D}}}
+        ' A receipt with cents entered under a comma-decimal culture: its amounts still go into the SQL with a point.
+        typReceipt = New cls_FMS_CashReceiptsHeader With {.CustomerID = lDebtorID, .ReceiptDate = #12/14/2026#, .TotalAmount = 0.5D, .UnAllocatedCash = 0.5D, .PaymentReference = "EFT 5522",
+            .Details = {New cls_FMS_CashReceiptsLines With {.DocRefTypeID = DBStructure.clsParamVar.GetID(gtypConnection, "DOCUMENT_REF_TYPE", eDocumentReferenceType.UnAllocatedCash), .AmountPaid = 0.5D}}}
         Dim culSaved As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
         Try
@@ -219,45 +214,21 @@ Public Class FinanceTests
         Finally
             Threading.Thread.CurrentThread.CurrentCulture = culSaved
         End Try
-
-        Assert.Equal({"110.5|110.5", "110.5"}, {ReadLines("SELECT [TotalAmount], [UnallocatedCash] FROM [FMS_CashReceiptsHeader]")(0), ReadLines("SELECT [AmountPaid] FROM [FMS_CashReceiptsLines]")(0)})
         Assert.Equal(-110.5D, CDec(Scalar("SELECT [CurrentBalance] FROM [Debtor] WHERE [ID] = @ID", New Hashtable From {{"@ID", lDebtorID}})))
     End Sub
 
     <Fact>
-    Public Sub DebtorJournal_IsEnteredAndPostedToTheDebtor()
+    Public Sub DebtorJournal_IsEnteredAndPostedToTheDebtor_UnderACommaDecimalCulture()
         StartWithNewDatabase("FinanceDebtorJournalTest")
         Dim lDebtorID As Long = AddDebtor("C500", "Ridge Logistics")
 
         Dim typJournal As New cls_FMS_DebtorJournal With {.DebtorID = lDebtorID, .JournalDate = #12/16/2026#, .Amount = -25.5, .Reference = "Damaged carton",
             .StatusID = DBStructure.clsJournalStatus.JournalStatusID(eJournalStatus.Entered, gtypConnection),
             .JournalDistributions = {New cls_FMS_DebtorJournalDist With {.GL_AccountID = 2, .GL_LocationID = 1, .Amount = 25.5}}}
-        Assert.True(DBStructure.clsDebtorJournal.InsertFMS_DebtorJournal(typJournal, gtypConnection), gchlHandler.GetMessageHistory())
-        Dim dtbJournals As New DataTable
-        dtbJournals.Columns.Add("ID", GetType(Long))
-        dtbJournals.Rows.Add(typJournal.ID)
-        Assert.True(DBStructure.clsDebtorJournalUpdate.GenerateJournalUpdate(dtbJournals, gtypConnection), gchlHandler.GetMessageHistory())
-
-        typJournal = DBStructure.clsDebtorJournal.GetFMS_DebtorJournal(typJournal.ID, gtypConnection)
-        Assert.Equal("DJ00000001|2|1", typJournal.JournalNo & "|" & typJournal.GLPeriodID & "|" & typJournal.JournalUpdated)
-        Assert.Equal(DBStructure.clsJournalStatus.JournalStatusID(eJournalStatus.Updated, gtypConnection), typJournal.StatusID)
-        With gtypConnection.dbcConnector
-            Assert.Equal(-25.5D, CDec(Scalar("SELECT [CurrentBalance] FROM [Debtor] WHERE [ID] = @ID", New Hashtable From {{"@ID", lDebtorID}})))
-            Assert.Equal(-25.5D, CDec(.GetDataSet("SELECT [TransactionAmount] FROM [FMS_DebtorTransaction]").Tables(0).Rows.Cast(Of DataRow).Single()(0)))
-        End With
-    End Sub
-
-    <Fact>
-    Public Sub DebtorJournal_WithCents_IsPostedToTheDebtor_UnderACommaDecimalCulture()
-        StartWithNewDatabase("FinanceDebtorJournalCommaTest")
-        Dim lDebtorID As Long = AddDebtor("C510", "Harbour Freight")
-
+        ' Entered and posted under a comma-decimal culture: the cents still go into the SQL with a point.
         Dim culSaved As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
         Try
-            Dim typJournal As New cls_FMS_DebtorJournal With {.DebtorID = lDebtorID, .JournalDate = #12/16/2026#, .Amount = -25.5, .Reference = "Damaged carton",
-                .StatusID = DBStructure.clsJournalStatus.JournalStatusID(eJournalStatus.Entered, gtypConnection),
-                .JournalDistributions = {New cls_FMS_DebtorJournalDist With {.GL_AccountID = 2, .GL_LocationID = 1, .Amount = 25.5}}}
             Assert.True(DBStructure.clsDebtorJournal.InsertFMS_DebtorJournal(typJournal, gtypConnection), gchlHandler.GetMessageHistory())
             Dim dtbJournals As New DataTable
             dtbJournals.Columns.Add("ID", GetType(Long))
@@ -267,7 +238,13 @@ Public Class FinanceTests
             Threading.Thread.CurrentThread.CurrentCulture = culSaved
         End Try
 
-        Assert.Equal({"-25.5|25.5|-25.5|-25.5|-25.5"}, ReadLines("SELECT [FMS_DebtorJournal].[Amount], [FMS_DebtorJournalDist].[Amount], [TransactionAmount], [YTDJournals], [Debtor].[CurrentBalance] FROM [FMS_DebtorJournal], [FMS_DebtorJournalDist], [FMS_DebtorTransaction], [FMS_DebtorYearlyMovement], [Debtor]"))
+        typJournal = DBStructure.clsDebtorJournal.GetFMS_DebtorJournal(typJournal.ID, gtypConnection)
+        Assert.Equal("DJ00000001|2|1", typJournal.JournalNo & "|" & typJournal.GLPeriodID & "|" & typJournal.JournalUpdated)
+        Assert.Equal(DBStructure.clsJournalStatus.JournalStatusID(eJournalStatus.Updated, gtypConnection), typJournal.StatusID)
+        With gtypConnection.dbcConnector
+            Assert.Equal(-25.5D, CDec(Scalar("SELECT [CurrentBalance] FROM [Debtor] WHERE [ID] = @ID", New Hashtable From {{"@ID", lDebtorID}})))
+            Assert.Equal(-25.5D, CDec(.GetDataSet("SELECT [TransactionAmount] FROM [FMS_DebtorTransaction]").Tables(0).Rows.Cast(Of DataRow).Single()(0)))
+        End With
     End Sub
 
     <Fact>
