@@ -120,19 +120,21 @@ Public Class clsConsignmentCostUpload
 			End If
 			If Not bSuccess Then
 				typConnection.dbcConnector.RollbackTransaction()
-				For Each typNegated As cls_TMS_ConsignmentCostUpload In lstNegated
-					typNegated.Charges = typNegated.Charges * -1
-				Next
 				typConnection.chlHandler.Err_Handler(Reflection.MethodInfo.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
 			End If
 			Return bSuccess
 		Catch ex As Exception
+			bSuccess = False
 			typConnection.dbcConnector.RollbackTransaction()
-			For Each typNegated As cls_TMS_ConsignmentCostUpload In lstNegated
-				typNegated.Charges = typNegated.Charges * -1
-			Next
 			typConnection.chlHandler.Err_Handler(Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
 			Return False
+		Finally
+			' A rolled-back batch gives the reversed items their charges back, so a retry negates them once.
+			If Not bSuccess Then
+				For Each typNegated As cls_TMS_ConsignmentCostUpload In lstNegated
+					typNegated.Charges = typNegated.Charges * -1
+				Next
+			End If
 		End Try
 	End Function
 

@@ -391,9 +391,6 @@ Public Class clsConsignmentPhotos
                 Next
             End If
 
-            'end of processing
-            typConnection.chlHandler.UserID = lngCurrentUserID
-
         Catch ex As Exception
             ' A row's open transaction is rolled back, so the row stays queued for the next run.
             If typConnection IsNot Nothing AndAlso typConnection.dbcConnector IsNot Nothing AndAlso typConnection.dbcConnector.IsInTransaction Then typConnection.dbcConnector.RollbackTransaction()

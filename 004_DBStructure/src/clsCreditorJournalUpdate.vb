@@ -91,7 +91,6 @@ Public Class clsCreditorJournalUpdate
     ''' </summary>
     Public Function UpdateJournal(ByVal lJournalID As Long, ByVal typConnection As IConnectionVars, Optional bIsReverse As Boolean = False, Optional bWithinTxn As Boolean = False) As Boolean
         Dim bResult As Boolean
-        Dim bOwnTxn As Boolean = False
         Try
             Dim typJournal As cls_FMS_CreditorJournal
             Dim typGLCalendar As cls_FMS_GL_Calendar = New cls_FMS_GL_Calendar
@@ -156,10 +155,7 @@ Public Class clsCreditorJournalUpdate
             End If
 
             ' Everything above only reads, so an early return leaves no open transaction.
-            If Not bWithinTxn Then
-                typConnection.dbcConnector.BeginTransaction()
-                bOwnTxn = True
-            End If
+            If Not bWithinTxn Then typConnection.dbcConnector.BeginTransaction()
 
             If bIsReverse Then
                 ' The amount is negated in memory, so the balance, transaction and movements all
@@ -195,7 +191,7 @@ Public Class clsCreditorJournalUpdate
                 End If
             End If
         Catch ex As Exception
-            If bOwnTxn Then typConnection.dbcConnector.RollbackTransaction()
+            If Not bWithinTxn AndAlso typConnection.dbcConnector.IsInTransaction Then typConnection.dbcConnector.RollbackTransaction()
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
             bResult = False
         End Try

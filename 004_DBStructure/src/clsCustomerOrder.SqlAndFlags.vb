@@ -394,7 +394,6 @@ Partial Public Class clsCustomerOrder
     ''' Returns False if the batch, the commit or anything else fails.
     ''' </summary>
     Public Shared Function AlterReleaseForPickingFlag(ByVal lstCustomerOrderID As List(Of Long), bSetFlag As Boolean, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars, Optional bIsAssignedToSecurity As Boolean = False, Optional lUserID As Long = 0, Optional dtePickingDate As Date? = Nothing) As Boolean
-        Dim bInTransaction As Boolean = False
         Try
             Dim sSQL As String = ""
             If bIsAssignedToSecurity Then
@@ -404,7 +403,6 @@ Partial Public Class clsCustomerOrder
             ' The transaction must be open before ExecTransaction so the security SQL and the flag
             ' change commit or roll back together.
             typConnection.dbcConnector.BeginTransaction()
-            bInTransaction = True
             Dim bReturn As Boolean = typConnection.dbcConnector.ExecTransaction(sSQL)
             ' Audit entries are written only after the batch ran and before the commit. An order
             ' number is looked up once per order.
@@ -416,12 +414,10 @@ Partial Public Class clsCustomerOrder
             End If
             If bReturn Then
                 bReturn = typConnection.dbcConnector.CommitTransaction()
-                bInTransaction = Not bReturn
             End If
             ' Covers both a failed batch and a failed commit. The error reported is the
             ' connector's last exception, not a thrown one.
             If Not bReturn Then
-                bInTransaction = False
                 typConnection.dbcConnector.RollbackTransaction()
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
             End If
@@ -445,7 +441,7 @@ Partial Public Class clsCustomerOrder
             End If
             Return bReturn
         Catch ex As Exception
-            If bInTransaction Then
+            If typConnection.dbcConnector.IsInTransaction Then
                 typConnection.dbcConnector.RollbackTransaction()
             End If
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)

@@ -337,8 +337,6 @@ Public Class clsEventScanningPhotos
                     Next
             End Select
 
-            typConnection.chlHandler.UserID = iCurrentUserID
-
         Catch ex As Exception
             ' A row's open transaction is rolled back, so the row stays queued for the next run.
             If typConnection IsNot Nothing AndAlso typConnection.dbcConnector IsNot Nothing AndAlso typConnection.dbcConnector.IsInTransaction Then typConnection.dbcConnector.RollbackTransaction()

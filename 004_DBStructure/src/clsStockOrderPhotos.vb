@@ -323,7 +323,6 @@ Public Class clsStockOrderPhotos
                     Next
 
             End Select
-            typConnection.chlHandler.UserID = lCurrentUserID
 
         Catch ex As Exception
             ' A row's open transaction is rolled back, so the row stays for the next run.
