@@ -144,6 +144,10 @@ Public Class clsDefaultValueVar
 
             'Determine Cached object exists? if not add it, if it does get the object so we can update it later (will need to update either way!)
             Dim TypCache As cls_CachedPrefs = _dicCachedPrefs.GetOrAdd(sCacheName, Function(skey) LoadCachedPrefs(typConnection, sGroupName))
+            If TypCache Is Nothing Then
+                _dicCachedPrefs.TryRemove(sCacheName, TypCache)
+                Return Nothing
+            End If
 
 
             'Determine if cache should be updated like we did before except here we update the cache AND as we just call the cachedprefs there is less code before we grab cached object
@@ -161,6 +165,7 @@ Public Class clsDefaultValueVar
                     'Load prefs for the first time or refresh here
                     'Get dataview of prefs stored to db
                     TypNewCache = LoadCachedPrefs(typConnection, sGroupName)
+                    If TypNewCache Is Nothing Then Return TypCache
                     ' Replaces the entry only if it is still the one read above; if another caller
                     ' already stored a newer one, this load is returned to this caller but not
                     ' stored.
