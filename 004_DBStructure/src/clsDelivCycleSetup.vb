@@ -346,7 +346,7 @@ Public Class clsDelivCycleSetup
             ' If we get here then we have a start date in the past, and a number of days in the cycle (at least 7)
             ' So, we now calculate which matching days exist in the cycle
             ' e.g. if days in total = 7, remainder = 5, days since start = 12  ... then there are 2 matching days in the cycle
-            iDaysSinceCalendarStart = Today.Subtract(typDelivCycleSetup.StartDate).Days
+            iDaysSinceCalendarStart = Today.Subtract(typDelivCycleSetup.StartDate.Date).Days
             iRemainder = iDaysSinceCalendarStart Mod iNumDaysInCycle
 
             ' Now that we know the remainder, we will find the last delivery sequence no., and return
@@ -456,7 +456,8 @@ Public Class clsDelivCycleSetup
     ''' <summary>
     ''' Walks the cycle that contains today, from its first day (today minus iRemainder) for
     ''' iNumDaysInCycle days, numbering each allowed weekday 1, 2, 3 and so on. It returns the
-    ''' number given to today, or 1 when today is not an allowed day. It also sets iMaxSeqNo to the
+    ''' number given to today, or when today is not an allowed day, one more than the allowed days
+    ''' before today in the cycle. It also sets iMaxSeqNo to the
     ''' count of allowed days in the whole cycle, which is 0 when no weekday is allowed.
     ''' </summary>
     Private Shared Function GetStartingSequenceNo(ByVal typDelivCycleSetup As cls_TMS_DelivCycleSetup, ByVal iNumDaysInCycle As Integer, ByVal iRemainder As Integer, ByRef iMaxSeqNo As Integer, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars) As Integer
@@ -523,6 +524,9 @@ Public Class clsDelivCycleSetup
                     If dtToday = Today Then
                         iSeqCount = iTempSeqNo
                     End If
+                End If
+                If blnValidDay = False AndAlso dtToday = Today Then
+                    iSeqCount = iTempSeqNo + 1
                 End If
 
                 dtToday = dtToday.AddDays(1)
