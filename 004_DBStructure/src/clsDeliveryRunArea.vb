@@ -350,6 +350,8 @@ Public Class clsDeliveryRunArea
 
         End Try
 
+        Return New cls_DeliveryRunArea
+
     End Function
 
 #End Region
