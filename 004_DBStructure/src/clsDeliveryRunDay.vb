@@ -97,6 +97,7 @@ Public Class clsDeliveryRunDay
         Catch ex As Exception
 
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            blnOK = False
 
         End Try
 
