@@ -50,6 +50,7 @@ Public Class clsDeviceLocationHistory
     ''' </summary>
     Private Shared Function GetLocationImageName(dr As DataRow)
         Dim imageUrl As String = dr.Field(Of String)("ImageURL")
+        If imageUrl Is Nothing Then Return Nothing
         If imageUrl.StartsWith("../Images/") Then
             imageUrl = imageUrl.Substring("../Images/".Length)
         End If
@@ -60,6 +61,11 @@ Public Class clsDeviceLocationHistory
 
         imageUrl = imageUrl.TrimEnd("."c)
         Return imageUrl
+    End Function
+
+    Private Shared Function NullToNothing(value As Object) As Object
+        If IsDBNull(value) Then Return Nothing
+        Return value
     End Function
 
     Public Shared Function Populate_DeviceLocationHistory(ByVal dtsDataset As DataSet, dteDateFrom As Date, dteDateTo As Date, typConnection As LANTAVIA.Interfaces.IConnectionVars) As List(Of cls_TMS_DeviceLocationHistory)
@@ -86,30 +92,29 @@ Public Class clsDeviceLocationHistory
                             With dr
 
 
-                                ' Columns are read with no DBNull handling. A null in any of them
-                                ' throws, the loop stops, and the list returned holds only the
-                                ' rows added before it.
+                                ' A null column is read as Nothing, so the property gets its
+                                ' default value and the row is still added.
                                 Dim clsDeviceLocationHistory As New cls_TMS_DeviceLocationHistory
 
-                                clsDeviceLocationHistory.ID = .Item("ID")
-                                clsDeviceLocationHistory.Timeslot = .Item("Timeslot")
-                                clsDeviceLocationHistory.DeviceID = .Item("DeviceID")
-                                clsDeviceLocationHistory.UserID = .Item("UserID")
-                                clsDeviceLocationHistory.Timestamp = .Item("Timestamp")
-                                clsDeviceLocationHistory.Latitude = .Item("Latitude")
-                                clsDeviceLocationHistory.Longitude = .Item("Longitude")
-                                clsDeviceLocationHistory.Speed = .Item("Speed")
-                                clsDeviceLocationHistory.Course = .Item("Course")
-                                clsDeviceLocationHistory.Altitude = .Item("Altitude")
-                                clsDeviceLocationHistory.Accuracy = .Item("Accuracy")
-                                clsDeviceLocationHistory.ServerDatetime = .Item("ServerDatetime")
-                                clsDeviceLocationHistory.DriverName = .Item("DriverName")
-                                clsDeviceLocationHistory.DeviceName = .Item("DeviceName")
-                                clsDeviceLocationHistory.MachineName = .Item("MachineName")
+                                clsDeviceLocationHistory.ID = NullToNothing(.Item("ID"))
+                                clsDeviceLocationHistory.Timeslot = NullToNothing(.Item("Timeslot"))
+                                clsDeviceLocationHistory.DeviceID = NullToNothing(.Item("DeviceID"))
+                                clsDeviceLocationHistory.UserID = NullToNothing(.Item("UserID"))
+                                clsDeviceLocationHistory.Timestamp = NullToNothing(.Item("Timestamp"))
+                                clsDeviceLocationHistory.Latitude = NullToNothing(.Item("Latitude"))
+                                clsDeviceLocationHistory.Longitude = NullToNothing(.Item("Longitude"))
+                                clsDeviceLocationHistory.Speed = NullToNothing(.Item("Speed"))
+                                clsDeviceLocationHistory.Course = NullToNothing(.Item("Course"))
+                                clsDeviceLocationHistory.Altitude = NullToNothing(.Item("Altitude"))
+                                clsDeviceLocationHistory.Accuracy = NullToNothing(.Item("Accuracy"))
+                                clsDeviceLocationHistory.ServerDatetime = NullToNothing(.Item("ServerDatetime"))
+                                clsDeviceLocationHistory.DriverName = NullToNothing(.Item("DriverName"))
+                                clsDeviceLocationHistory.DeviceName = NullToNothing(.Item("DeviceName"))
+                                clsDeviceLocationHistory.MachineName = NullToNothing(.Item("MachineName"))
                                 ' The entity's EventID comes from the "Event" column.
-                                clsDeviceLocationHistory.EventID = .Item("Event")
+                                clsDeviceLocationHistory.EventID = NullToNothing(.Item("Event"))
                                 clsDeviceLocationHistory.ImageURL = GetLocationImageName(dr)
-                                clsDeviceLocationHistory.Timestep = .Item("Timestep")
+                                clsDeviceLocationHistory.Timestep = NullToNothing(.Item("Timestep"))
 
 
                                 lstDeviceLocations.Add(clsDeviceLocationHistory)
