@@ -405,7 +405,7 @@ Public Class clsDistributions_DebtorJournal
 	End Function
 
 	''' <summary>
-	''' On an exception this returns whatever was filled in so far, with no failure flag.
+	''' On an exception this reports the error and passes it on to the caller.
 	''' </summary>
 	Private Shared Function GetDebtorJournal(lDebtorJournalID As Long, typConnection As LANTAVIA.Interfaces.IConnectionVars) As LANTAVIA.Entities.cls_FMS_DebtorJournal
 		Dim typDebtorJournal As New LANTAVIA.Entities.cls_FMS_DebtorJournal
@@ -417,19 +417,19 @@ Public Class clsDistributions_DebtorJournal
 			clsDebtorJournalDistribution.PopulateDistributions(typDebtorJournal, vwDistributions, typConnection)
 		Catch ex As Exception
 			typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+			Throw
 		End Try
 		Return typDebtorJournal
 	End Function
 
 	Private Shared Function GetDistribution(lDocTypeID As Long, lHeaderID As Long, lGLPeriodID As Long, typJournal As LANTAVIA.Entities.cls_FMS_DebtorJournal, typConnection As LANTAVIA.Interfaces.IConnectionVars) As LANTAVIA.Entities.cls_FMS_DistributionDetail()
 		Dim typDistributionDetail As LANTAVIA.Entities.cls_FMS_DistributionDetail
-		' Starts as an empty array, so an exception before the ReDim gives the caller zero
-		' lines.
+		' Starts as an empty array. An exception before the ReDim is passed on to the
+		' caller.
 		Dim cmdColl(-1) As LANTAVIA.Entities.cls_FMS_DistributionDetail
 		Try
 			' One distribution detail per debtor journal distribution. If an exception stops
-			' the loop, the later slots stay Nothing, and the caller's Amount access throws
-			' into its Catch.
+			' the loop, it is passed on into the caller's Catch.
 			ReDim cmdColl(typJournal.JournalDistributions.Length - 1)
 			For lCurrD As Integer = 0 To typJournal.JournalDistributions.Length - 1
 				Dim typDist As LANTAVIA.Entities.cls_FMS_DebtorJournalDist = typJournal.JournalDistributions(lCurrD)
@@ -452,6 +452,7 @@ Public Class clsDistributions_DebtorJournal
 			Next
 		Catch ex As Exception
 			typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+			Throw
 		End Try
 		Return cmdColl
 	End Function
