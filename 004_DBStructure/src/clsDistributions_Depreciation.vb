@@ -123,7 +123,7 @@ Public Class clsDistributions_Depreciation
                         ' Rows with a null ID, such as the summary row, are skipped and do not
                         ' advance the progress bar.
                         If Not IsDBNull(dtvDataView(i)("ID")) Then
-                            With dtvDataView.Table.Rows(i)
+                            With dtvDataView(i)
                                 typAMSDist.AssetDeprID = .Item("ID")
                                 typAMSDist.AssetID = .Item("AssetID")
                                 typAMSDist.Amount = .Item("BookDepr")
@@ -142,7 +142,7 @@ Public Class clsDistributions_Depreciation
                                 If dteStartDate > dteEndDate Then
                                     dteEndDate = dteStartDate
                                 End If
-                            End With ' dtvDataView.Table.Rows(i)
+                            End With ' dtvDataView(i)
 
                             typDistDetailList = Mod_GlobalVariables.gcsiClient.GeneralLedger.GetDistributionDetail_Depreciation(lDocTypeID, lPreviewJournalHeaderID, lGLPeriodID, dteEndDate, typAMSDist)
                             ' A record that yields no distribution lines fails the whole run, and
@@ -164,7 +164,7 @@ Public Class clsDistributions_Depreciation
 
                             ' The record's distribution lines and its distributed flag go in one
                             ' batch, so a record is never flagged without its lines.
-                            lDepreciationID = dtvDataView.Table.Rows(i)("ID")
+                            lDepreciationID = dtvDataView(i)("ID")
                             'mark the depreciation record as distributed
                             SqlStr &= clsAssetDepreciation.GetSQL_UpdateDepreciationDistributedFlag(lDepreciationID, LANTAVIA.Enums.YesNoType.YES, typConnection) & vbNewLine & vbNewLine
 
