@@ -123,6 +123,7 @@ Public Class clsDocumentStorage
                 Return False
             End If
         Catch ex As Exception
+            bSuccess = False
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
 
@@ -184,6 +185,7 @@ Public Class clsDocumentStorage
             End If
 
         Catch ex As Exception
+            bSuccess = False
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
 
@@ -354,6 +356,7 @@ Public Class clsDocumentStorage
             End If
 
         Catch ex As Exception
+            bSuccess = False
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
 
