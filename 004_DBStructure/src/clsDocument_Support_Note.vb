@@ -346,6 +346,7 @@ Public Class clsDocument_Support_Note
                 End If
                 ' sPath and sFileName are joined with no separator, so sPath must end with one.
                 .FileContent = GetFileContent(sPath & sFileName, typConnection)
+                If .FileContent Is Nothing Then Return False
                 .Filename = sNewFileName
             End With
 
@@ -365,7 +366,7 @@ Public Class clsDocument_Support_Note
     Public Shared Function DeleteDocFromServer(ByVal sFileName As String, ByVal sServerFullPath As String, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars) As Boolean
         Try
             Dim sAPIUrl As String = String.Format("http://{0}:{1}/api/DocumentStorage/DeleteFile", sysInfo.ServerIP, sysInfo.ServerPortNo)
-            Dim response As HttpResponseMessage = gcmlAPIHelper.DeleteFile(sAPIUrl, sFileName & sServerFullPath)
+            Dim response As HttpResponseMessage = gcmlAPIHelper.DeleteFile(sAPIUrl, sServerFullPath & sFileName)
 
             Return response.IsSuccessStatusCode
         Catch ex As Exception
@@ -376,16 +377,17 @@ Public Class clsDocument_Support_Note
 
     Public Shared Function GetFileContent(ByVal sFileName As String, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars) As Byte()
         Try
-            Dim fs As New IO.FileStream(sFileName, FileMode.Open)
-            Dim afile() As Byte
-            Dim br As IO.BinaryReader = New IO.BinaryReader(fs)
-            ' Length is narrowed to Integer, so a file over Integer.MaxValue bytes raises an
-            ' overflow. That error is reported and the function returns Nothing, as it does for a
-            ' missing file.
-            afile = br.ReadBytes(CType(fs.Length, Integer))
-            br.Close()
-            fs.Close()
-            Return afile
+            Using fs As New IO.FileStream(sFileName, FileMode.Open)
+                Dim afile() As Byte
+                Dim br As IO.BinaryReader = New IO.BinaryReader(fs)
+                ' Length is narrowed to Integer, so a file over Integer.MaxValue bytes raises an
+                ' overflow. That error is reported and the function returns Nothing, as it does for a
+                ' missing file.
+                afile = br.ReadBytes(CType(fs.Length, Integer))
+                br.Close()
+                fs.Close()
+                Return afile
+            End Using
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
@@ -436,33 +438,34 @@ Public Class clsDocument_Support_Note
 
         Try
             'Save rtf to the local machine
-            Dim FileStream As FileStream = New FileStream(sFileName, FileMode.Create)
-            ' The local file is opened with FileMode.Create before the server is asked, so any
-            ' existing file at sFileName is emptied first. If the request fails or the reply has
-            ' an empty Filename, that empty file stays on disk and the function still returns
-            ' True.
-            Dim bw As BinaryWriter = New BinaryWriter(FileStream)
+            Using FileStream As FileStream = New FileStream(sFileName, FileMode.Create)
+                ' The local file is opened with FileMode.Create before the server is asked, so any
+                ' existing file at sFileName is emptied first. If the request fails or the reply has
+                ' an empty Filename, that empty file stays on disk and the function still returns
+                ' True.
+                Dim bw As BinaryWriter = New BinaryWriter(FileStream)
 
-            ' sServerFullPath is not a path here. It is the description used to look up the
-            ' SUPPORT_LOCATION parameter, whose TextField1 is put in front of sPath. For example,
-            ' a TextField1 of "Base\" and an sPath of "n1.rtf" give "Base\n1.rtf".
-            sPath = typConnection.prmParameters.GetParamClass("SUPPORT_LOCATION", LANTAVIA.Enums.SearchParam_SortByTypes.Description, sServerFullPath).TextField1 & sPath
+                ' sServerFullPath is not a path here. It is the description used to look up the
+                ' SUPPORT_LOCATION parameter, whose TextField1 is put in front of sPath. For example,
+                ' a TextField1 of "Base\" and an sPath of "n1.rtf" give "Base\n1.rtf".
+                sPath = typConnection.prmParameters.GetParamClass("SUPPORT_LOCATION", LANTAVIA.Enums.SearchParam_SortByTypes.Description, sServerFullPath).TextField1 & sPath
 
-            Dim sAPIUrl As String = String.Format("http://{0}:{1}/api/DocumentStorage/GetFile", sysInfo.ServerIP, sysInfo.ServerPortNo)
-            Dim response As HttpResponseMessage = gcmlAPIHelper.GetFile(sAPIUrl, sPath)
-            If response.IsSuccessStatusCode Then
-                typServerFile = JsonConvert.DeserializeObject(Of cls_FileStructure)(response.Content.ReadAsStringAsync.Result)
-            End If
+                Dim sAPIUrl As String = String.Format("http://{0}:{1}/api/DocumentStorage/GetFile", sysInfo.ServerIP, sysInfo.ServerPortNo)
+                Dim response As HttpResponseMessage = gcmlAPIHelper.GetFile(sAPIUrl, sPath)
+                If response.IsSuccessStatusCode Then
+                    typServerFile = JsonConvert.DeserializeObject(Of cls_FileStructure)(response.Content.ReadAsStringAsync.Result)
+                End If
 
-            ' This tests Filename rather than FileContent, so content is written whenever the
-            ' reply names a file.
-            If Not typServerFile Is Nothing AndAlso typServerFile.Filename.Length > 0 Then
-                bw.Write(typServerFile.FileContent)
-            End If
-            bw.Close()
-            FileStream.Close()
+                ' This tests Filename rather than FileContent, so content is written whenever the
+                ' reply names a file.
+                If Not typServerFile Is Nothing AndAlso typServerFile.Filename.Length > 0 Then
+                    bw.Write(typServerFile.FileContent)
+                End If
+                bw.Close()
+                FileStream.Close()
 
-            Return True
+                Return True
+            End Using
 
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
