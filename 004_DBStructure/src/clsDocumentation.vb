@@ -96,6 +96,7 @@ Public Class clsDocumentation
                 ' The new ID is copied back only after ExecSQL succeeds. On failure the entity
                 ' keeps its previous ID.
                 typDocumentation.ID = typConnection.dbcConnector.Identity
+                typDocumentation.DocumentationNo = GetDocumentation(CLng(typDocumentation.ID), typConnection).DocumentationNo
             Else
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
             End If
