@@ -82,10 +82,10 @@ Public Class clsDriver
             bReturn = typConnection.dbcConnector.BeginTransaction
             If bReturn Then
                 ' The address is saved first so the new or existing AddressID is on typDriver
-                ' before the UPDATE text is built. The ML-path UPDATE writes that AddressID.
+                ' before the UPDATE text is built. Either UPDATE below writes that AddressID.
                 typDriver.AddressID = clsAddress.SaveAddress(typDriver.Address, typConnection)
-                If typDriver.AddressID > -1 Then
-                    bReturn = True
+                If typDriver.AddressID <= -1 Then
+                    bReturn = False
                 End If
             End If
 
@@ -151,13 +151,15 @@ Public Class clsDriver
             bReturn = typConnection.dbcConnector.BeginTransaction
             If bReturn Then
                 typDriver.AddressID = clsAddress.SaveAddress(typDriver.Address, typConnection)
-                If typDriver.AddressID > -1 Then
-                    bReturn = True
+                If typDriver.AddressID <= -1 Then
+                    bReturn = False
                 End If
             End If
 
-            sSQL = GetSQL_Insert_TMS_Driver(typDriver, typConnection)
-            bReturn = typConnection.dbcConnector.ExecTransaction(sSQL)
+            If bReturn Then
+                sSQL = GetSQL_Insert_TMS_Driver(typDriver, typConnection)
+                bReturn = typConnection.dbcConnector.ExecTransaction(sSQL)
+            End If
 
             If bReturn Then
                 ' The new identity must be read straight after the INSERT, before any other
@@ -508,8 +510,8 @@ Public Class clsDriver
     End Function
 
     ''' <summary>
-    ''' UPDATE used when editing in a non-default language. EmployeeNo, Name, Position, Comments,
-    ''' EmployeeNotes and AddressID are not written here; the ML step in UpdateDriver handles the
+    ''' UPDATE used when editing in a non-default language. EmployeeNo, Name, Position, Comments and
+    ''' EmployeeNotes are not written here; the ML step in UpdateDriver handles the
     ''' translated text.
     ''' </summary>
     Public Shared Function GetSQL_Update_TMS_Driver_NonML(ByVal typTMS_Driver As cls_TMS_Driver, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars) As String
@@ -528,6 +530,7 @@ Public Class clsDriver
                 sSQL = sSQL & ", [Salary] = " & .Salary
                 sSQL = sSQL & ", [Allowance] = " & .Allowance
                 sSQL = sSQL & ", [ContractID] = " & .ContractID
+                sSQL = sSQL & ", [AddressID] = " & .AddressID
                 sSQL = sSQL & ", [TelephoneNo] = " & typConnection.dbcConnector.Str2SQL(.TelephoneNo)
                 sSQL = sSQL & ", [AltPhoneNo] = " & typConnection.dbcConnector.Str2SQL(.AltPhoneNo)
                 sSQL = sSQL & ", [EmailAddress] = " & typConnection.dbcConnector.Str2SQL(.EmailAddress)
