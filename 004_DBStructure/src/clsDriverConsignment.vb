@@ -125,7 +125,7 @@ Public Class clsDriverConsignment
 
                                 'Check if the follow columns exist in the dataset, then assign their values (Consolidate)
                                 If dtsDataset.Tables(0).Columns.Contains("ManifestLineArrived") AndAlso Not IsDBNull(dr("ManifestLineArrived")) Then clsDriverCons.Arrived = dr("ManifestLineArrived")
-                                If dtsDataset.Tables(0).Columns.Contains("IsConsolidated") AndAlso Not IsDBNull(dr("IsConsolidated")) Then clsDriverCons.Consolidated = IIf(dr("Consolidated") = 1, True, False)
+                                If dtsDataset.Tables(0).Columns.Contains("IsConsolidated") AndAlso Not IsDBNull(dr("IsConsolidated")) Then clsDriverCons.Consolidated = IIf(dr("IsConsolidated") = 1, True, False)
 
                                 lstDriverCons.Add(clsDriverCons)
                             End With
