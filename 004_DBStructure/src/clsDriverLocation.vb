@@ -301,12 +301,13 @@ Public Class clsDriverLocation
             ' The latest position is the row with the highest log ID per user, not the newest
             ' Timestamp.
             strSQL += "	SELECT MAX(PDA_LocationLog.ID) AS ID " & vbCrLf
-            ' STDEV runs over every logged point of the user, not a recent window. A user with a
-            ' single log row gets NULL, which the image choice reads as 0. Casting to 4 places
+            ' STDEV runs only over the user's points from the last day, the same window as the live
+            ' query. A user with at most one point in that window gets NULL, which the image choice
+            ' reads as 0. Casting to 4 places
             ' rounds, so a spread of 0.00496 comes back as 0.0050, which is neither below nor
             ' above 0.005.
-            strSQL += "		,CAST(STDEV(Latitude) AS DECIMAL(14, 4)) AS LatDiff " & vbCrLf
-            strSQL += "		,CAST(STDEV(Longitude) AS DECIMAL(14, 4)) AS LongDiff " & vbCrLf
+            strSQL += "		,CAST(STDEV(CASE WHEN [Timestamp] >= DATEADD(day,-1,GETDATE()) THEN Latitude END) AS DECIMAL(14, 4)) AS LatDiff " & vbCrLf
+            strSQL += "		,CAST(STDEV(CASE WHEN [Timestamp] >= DATEADD(day,-1,GETDATE()) THEN Longitude END) AS DECIMAL(14, 4)) AS LongDiff " & vbCrLf
             strSQL += "		,UserID " & vbCrLf
             strSQL += "	FROM PDA_LocationLog " & vbCrLf
             strSQL += "	GROUP BY UserID " & vbCrLf
