@@ -170,9 +170,9 @@ Public Class clsDriverPaymtDetail
             '*** WorkingDate
             sSQL &= ", " & typConnection.dbcConnector.Date2SQL(typFields.WorkingDate)
             '*** WorkingHours
-            sSQL &= ", " & typFields.WorkingHours
+            sSQL &= ", " & Convert.ToString(typFields.WorkingHours, System.Globalization.CultureInfo.InvariantCulture)
             '*** HourlyRate
-            sSQL &= ", " & typFields.HourlyRate
+            sSQL &= ", " & Convert.ToString(typFields.HourlyRate, System.Globalization.CultureInfo.InvariantCulture)
             '*** TypeID
             sSQL &= ", " & typFields.TypeID
             '*** Override
@@ -212,9 +212,9 @@ Public Class clsDriverPaymtDetail
             '*** WorkingDate
             sSQL &= ", [WorkingDate] = " & typConnection.dbcConnector.Date2SQL(typFields.WorkingDate)
             '*** WorkingHours
-            sSQL &= ", [WorkingHours] = " & typFields.WorkingHours
+            sSQL &= ", [WorkingHours] = " & Convert.ToString(typFields.WorkingHours, System.Globalization.CultureInfo.InvariantCulture)
             '*** HourlyRate
-            sSQL &= ", [HourlyRate] = " & typFields.HourlyRate
+            sSQL &= ", [HourlyRate] = " & Convert.ToString(typFields.HourlyRate, System.Globalization.CultureInfo.InvariantCulture)
             '*** TypeID
             sSQL &= ", [TypeID] = " & typFields.TypeID
             '*** Override
