@@ -161,13 +161,13 @@ Public Class clsDriverPaymtHeader
                 strSQL += "  " & strPaymentNo
                 strSQL += ", " & typConnection.dbcConnector.Date2SQL(.PaymentDate)
                 strSQL += ", " & .DriverID
-                strSQL += ", " & .HourlyRate
+                strSQL += ", " & .HourlyRate.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 strSQL += ", " & typConnection.dbcConnector.Str2SQL(.Notes)
-                strSQL += ", " & .TotalDeliveryHours
-                strSQL += ", " & .TotalPickupHours
-                strSQL += ", " & .TotalDeliveryCost
-                strSQL += ", " & .TotalPickupCost
-                strSQL += ", " & .TotalAmount
+                strSQL += ", " & .TotalDeliveryHours.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strSQL += ", " & .TotalPickupHours.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strSQL += ", " & .TotalDeliveryCost.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strSQL += ", " & .TotalPickupCost.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strSQL += ", " & .TotalAmount.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 strSQL += ", " & .StatusID
 
                 strSQL += ", " & .GLLocationID
@@ -175,8 +175,8 @@ Public Class clsDriverPaymtHeader
                 strSQL += ", " & .CreatedBy
                 strSQL += ", " & .LastUpdatedBy
 
-                strSQL += ", " & .NetAmount
-                strSQL += ", " & .TotalTax
+                strSQL += ", " & .NetAmount.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strSQL += ", " & .TotalTax.ToString(System.Globalization.CultureInfo.InvariantCulture)
 
                 strSQL += ", getdate() "
                 strSQL += ", getdate() "
@@ -206,17 +206,17 @@ Public Class clsDriverPaymtHeader
                 strSQL += " SET "
                 strSQL += "  [PaymentDate] = " & typConnection.dbcConnector.Date2SQL(.PaymentDate)
                 strSQL += ", [DriverID] = " & .DriverID
-                strSQL += ", [HourlyRate] = " & .HourlyRate
+                strSQL += ", [HourlyRate] = " & .HourlyRate.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 strSQL += ", [Notes] = " & typConnection.dbcConnector.Str2SQL(.Notes)
-                strSQL += ", [TotalDeliveryHours] = " & .TotalDeliveryHours
-                strSQL += ", [TotalPickupHours] = " & .TotalPickupHours
-                strSQL += ", [TotalDeliveryCost] = " & .TotalDeliveryCost
-                strSQL += ", [TotalPickupCost] = " & .TotalPickupCost
-                strSQL += ", [TotalAmount] = " & .TotalAmount
+                strSQL += ", [TotalDeliveryHours] = " & .TotalDeliveryHours.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strSQL += ", [TotalPickupHours] = " & .TotalPickupHours.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strSQL += ", [TotalDeliveryCost] = " & .TotalDeliveryCost.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strSQL += ", [TotalPickupCost] = " & .TotalPickupCost.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strSQL += ", [TotalAmount] = " & .TotalAmount.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 strSQL += ", [StatusID] = " & .StatusID
                 strSQL += ", [GLLocationID] = " & .GLLocationID
-                strSQL += ", [NetAmount] = " & .NetAmount
-                strSQL += ", [TotalTax] = " & .TotalTax
+                strSQL += ", [NetAmount] = " & .NetAmount.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strSQL += ", [TotalTax] = " & .TotalTax.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 strSQL += ", [LastUpdatedBy] = " & .LastUpdatedBy
                 strSQL += ", [LastUpdated] = " & "getdate() "
                 strSQL += ", [Printed] = " & CInt(.Printed)
@@ -247,18 +247,18 @@ Public Class clsDriverPaymtHeader
                 strSQL = " UPDATE [TMS_DriverPaymtHeader] "
                 strSQL += " SET "
                 strSQL += "  [DriverID] = " & .DriverID
-                strSQL += ", [HourlyRate] = " & .HourlyRate
-                strSQL += ", [TotalDeliveryHours] = " & .TotalDeliveryHours
-                strSQL += ", [TotalPickupHours] = " & .TotalPickupHours
-                strSQL += ", [TotalDeliveryCost] = " & .TotalDeliveryCost
-                strSQL += ", [TotalPickupCost] = " & .TotalPickupCost
-                strSQL += ", [TotalAmount] = " & .TotalAmount
+                strSQL += ", [HourlyRate] = " & .HourlyRate.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strSQL += ", [TotalDeliveryHours] = " & .TotalDeliveryHours.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strSQL += ", [TotalPickupHours] = " & .TotalPickupHours.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strSQL += ", [TotalDeliveryCost] = " & .TotalDeliveryCost.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strSQL += ", [TotalPickupCost] = " & .TotalPickupCost.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strSQL += ", [TotalAmount] = " & .TotalAmount.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 strSQL += ", [StatusID] = " & .StatusID
                 strSQL += ", [GLLocationID] = " & .GLLocationID
                 strSQL += ", [LastUpdatedBy] = " & .LastUpdatedBy
                 strSQL += ", [LastUpdated] = " & "getdate() "
-                strSQL += ", [NetAmount] = " & .NetAmount
-                strSQL += ", [TotalTax] = " & .TotalTax
+                strSQL += ", [NetAmount] = " & .NetAmount.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strSQL += ", [TotalTax] = " & .TotalTax.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 strSQL += ", [Printed] = " & CInt(.Printed)
                 strSQL += " WHERE "
                 strSQL += " [ID] "
@@ -407,6 +407,10 @@ Public Class clsDriverPaymtHeader
 
             sSQL = " UPDATE [TMS_DriverPaymtHeader] "
             sSQL &= " SET [Printed] = " & YesNoType.Yes
+
+            If lstPaymentIDs.Count = 0 Then
+                Return True
+            End If
 
             sSQL &= " WHERE [ID] IN ( "
 
