@@ -206,7 +206,7 @@ Public Class clsDriverRoute
                         ' every other column is written back with the values just loaded.
                         If typDriverRoute.ID > 0 Then 'Route exists, update
                             typDriverRoute.OrderPosition = typConsignment.DriverRouteOrderPosition
-                            blnRet = clsDriverRoute.UpdateDriverRoute(typDriverRoute, typConnection)
+                            blnRet = clsDriverRoute.UpdateDriverRoute(typDriverRoute, typConnection) And blnRet
                         Else
                             typDriverRoute = New cls_TMS_DriverRoute
                             With typConsignment
@@ -222,7 +222,7 @@ Public Class clsDriverRoute
                                 typDriverRoute.LastUpdatedBy = lUserID
                                 typDriverRoute.OrderPosition = .DriverRouteOrderPosition
                             End With
-                            blnRet = clsDriverRoute.InsertDriverRoute(typDriverRoute, typConnection)
+                            blnRet = clsDriverRoute.InsertDriverRoute(typDriverRoute, typConnection) And blnRet
                         End If
 
                     End If
@@ -286,8 +286,10 @@ Public Class clsDriverRoute
             Dim blnRet As Boolean = True
 
             blnRet = typConnection.dbcConnector.BeginTransaction
-            sSQL = GetSQL_Insert_TMS_DriverRoute(typDriverRoute, typConnection)
-            blnRet = typConnection.dbcConnector.ExecTransaction(sSQL)
+            If blnRet = True Then
+                sSQL = GetSQL_Insert_TMS_DriverRoute(typDriverRoute, typConnection)
+                blnRet = typConnection.dbcConnector.ExecTransaction(sSQL)
+            End If
 
             If blnRet = True Then
                 ' The identity is read straight after the INSERT, inside the open transaction and
