@@ -85,7 +85,7 @@ Public Class clsDynamicPricing
             If typClass IsNot Nothing Then
                Dim methodMyParams(0) As Object
                methodMyParams(0) = typConnection
-               typConsignmentModule = CType(Activator.CreateInstance(GetType(clsConsignmentPricing), methodMyParams(0)), clsConsignmentPricing)
+               typConsignmentModule = CType(Activator.CreateInstance(typClass, methodMyParams(0)), clsConsignmentPricing)
             End If
          End If
 
@@ -125,7 +125,7 @@ Public Class clsDynamicPricing
             If typClass IsNot Nothing Then
                methodMyParams(0) = typConnection
 
-               typInventoryModule = CType(Activator.CreateInstance(GetType(Inventory_Pricing), methodMyParams), Inventory_Pricing)
+               typInventoryModule = CType(Activator.CreateInstance(typClass, methodMyParams), Inventory_Pricing)
 
             End If
          End If
@@ -170,7 +170,7 @@ Public Class clsDynamicPricing
             If typClass IsNot Nothing Then
                methodMyParams(0) = typConnection
 
-               typInventoryCostingModule = CType(Activator.CreateInstance(GetType(Inventory_Costing), methodMyParams), Inventory_Costing)
+               typInventoryCostingModule = CType(Activator.CreateInstance(typClass, methodMyParams), Inventory_Costing)
 
             End If
          End If
@@ -213,7 +213,7 @@ Public Class clsDynamicPricing
             If typClass IsNot Nothing Then
                methodMyParams(0) = typConnection
 
-               typWMS_ServicerRateModule = CType(Activator.CreateInstance(GetType(WMS_ServiceRate_Pricing), methodMyParams), WMS_ServiceRate_Pricing)
+               typWMS_ServicerRateModule = CType(Activator.CreateInstance(typClass, methodMyParams), WMS_ServiceRate_Pricing)
 
             End If
          End If
@@ -259,7 +259,7 @@ Public Class clsDynamicPricing
          If typClass IsNot Nothing Then
             If typClass.Name.ToUpper = "TRANSPORTPRICINGPRINTING" Then
                methodMyParams(0) = typConnection
-               typTransportPricingPrinting = CType(Activator.CreateInstance(GetType(TransportPricingPrinting), methodMyParams), TransportPricingPrinting)
+               typTransportPricingPrinting = CType(Activator.CreateInstance(typClass, methodMyParams), TransportPricingPrinting)
             End If
          End If
 
@@ -303,7 +303,7 @@ Public Class clsDynamicPricing
             ' name check.
             If typClass.Name.ToUpper = "CUSTOMERPRICINGPRINTING" Then
                methodMyParams(0) = typConnection
-               typCustomerPricingPrinting = CType(Activator.CreateInstance(GetType(CustomerPricingPrinting), methodMyParams), CustomerPricingPrinting)
+               typCustomerPricingPrinting = CType(Activator.CreateInstance(typClass, methodMyParams), CustomerPricingPrinting)
             End If
          End If
 
@@ -345,7 +345,7 @@ Public Class clsDynamicPricing
                Dim methodMyParams(0) As Object
                methodMyParams(0) = typConnection
 
-               typManifestCostingModule = CType(Activator.CreateInstance(GetType(Transport_Costing), methodMyParams), Transport_Costing)
+               typManifestCostingModule = CType(Activator.CreateInstance(typClass, methodMyParams), Transport_Costing)
 
             End If
          End If
@@ -426,7 +426,7 @@ Public Class clsDynamicPricing
             If typClass IsNot Nothing Then
                methodMyParams(0) = typConnection
 
-               typMicroLabTestPricing = CType(Activator.CreateInstance(GetType(MicroLabTestPricing), methodMyParams), MicroLabTestPricing)
+               typMicroLabTestPricing = CType(Activator.CreateInstance(typClass, methodMyParams), MicroLabTestPricing)
 
             End If
          End If
