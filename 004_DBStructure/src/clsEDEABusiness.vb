@@ -105,13 +105,13 @@ Public Class clsEDEABusiness
             strSelectStatement += " SELECT 0 as ConsignmentID"
             strSelectStatement += " , TMS_TransportPackage.ID as TransportPackageID"
             strSelectStatement += " , TMS_TransportPackage.PackageNumber AS Consignment_Number"
-            strSelectStatement += " , SUM(ISNULL(PackageItem.Weight, 0)) AS [TotalWeight]"
+            strSelectStatement += " , MAX(ISNULL(PackageItem.Weight, 0)) AS [TotalWeight]"
 
             'Container Dimensions retreived by container type
             strSelectStatement += " , ISNULL(P_ContainerType.NumField1, Fleet.BodySizeInternalLength) AS [Length]"
             strSelectStatement += " , ISNULL(P_ContainerType.NumField3, Fleet.BodySizeInternaWidth) AS [Width]"
             strSelectStatement += " , ISNULL(P_ContainerType.NumField4, Fleet.BodySizeInternaHeight) AS [Height]"
-            strSelectStatement += " , SUM(ISNULL(PackageItem.Weight, 0)) + COALESCE(Fleet.Tare, TMS_Container.Weight, 0) AS GrossWeight"
+            strSelectStatement += " , MAX(ISNULL(PackageItem.Weight, 0)) + COALESCE(Fleet.Tare, TMS_Container.Weight, 0) AS GrossWeight"
 
             strSelectStatement += " FROM TMS_TransportPackage "
             strSelectStatement += " LEFT JOIN TMS_TransportPackageLine ON TMS_TransportPackage.ID = TMS_TransportPackageLine.TransportPackageID"
@@ -166,18 +166,18 @@ Public Class clsEDEABusiness
         typCreateBookingRequest.ContentWeight = rowConsign("TotalWeight")
 
         'Consignor
-        typCreateBookingRequest.ConsignorName = If(String.IsNullOrEmpty(typConsignment.ReceiverName), typConsignment.ReceiverContactName, typConsignment.ReceiverName)
+        typCreateBookingRequest.ConsignorName = If(String.IsNullOrEmpty(typConsignment.SenderName), typConsignment.SenderContactName, typConsignment.SenderName)
         typCreateBookingRequest.ConsignorSendConfirm = "yes"
-        typCreateBookingRequest.ConsignorMobile = typConsignment.ReceiverTelephoneNo
+        typCreateBookingRequest.ConsignorMobile = typConsignment.SenderTelephoneNo
         typCreateBookingRequest.ConsignorEmail = ""
         typCreateBookingRequest.ConsignorRego = ""
         typCreateBookingRequest.ConsignorMake = ""
         typCreateBookingRequest.ConsignorModel = ""
 
         'Consignee
-        typCreateBookingRequest.ConsigneeName = If(String.IsNullOrEmpty(typConsignment.SenderName), typConsignment.SenderContactName, typConsignment.SenderName)
+        typCreateBookingRequest.ConsigneeName = If(String.IsNullOrEmpty(typConsignment.ReceiverName), typConsignment.ReceiverContactName, typConsignment.ReceiverName)
         typCreateBookingRequest.ConsigneeSendConfirm = "yes"
-        typCreateBookingRequest.ConsigneeMobile = typConsignment.SenderTelephoneNo
+        typCreateBookingRequest.ConsigneeMobile = typConsignment.ReceiverTelephoneNo
         typCreateBookingRequest.ConsigneeEmail = ""
         typCreateBookingRequest.ConsigneeRego = ""
         typCreateBookingRequest.ConsigneeMake = ""
