@@ -35,6 +35,7 @@ Public Class clsEOYJournal
             ' returning 0.
             lGLYearID = dtvView(0)("GLYearID")
             typJournal = GetJournalHeader(lGLYearID, typConnection)
+            If typJournal.ReviewProcessStatusID < 1 Then Return 0
             ' VB ReDim sets the upper bound, so this allocates Count + 1 slots. The extra last
             ' slot is filled with the retained earnings line after the loop.
             ReDim typJournal._DistributionDetail(dtvView.Count)
