@@ -171,7 +171,7 @@ Public Class clsEPGDocument
                 sReturn &= ", getdate() "
                 sReturn &= ", " & .LastUserID
                 sReturn &= ", getdate() "
-                ' Active is written as Boolean.ToString, which gives True or False in the SQL
+                ' Active is a YesNoType, so it is written as its number, 1 or 0, in the SQL
                 ' text.
                 sReturn &= ", " & .Active
                 sReturn &= " ) "
@@ -411,6 +411,8 @@ Public Class clsEPGDocument
     ''' <remarks></remarks>
     Public Shared Sub PrintCustomerOrderEPGForms(ByVal lCustomerOrderID As Long, ByVal typConnection As IConnectionVars, Optional ByVal pstSettings As PrinterSettings = Nothing)
 
+        Dim myPDFViewer As PdfViewer = Nothing
+
         Try
             'determine all of the DG documents linked to this order, and 
             'load them all into a single viewer to print
@@ -423,12 +425,12 @@ Public Class clsEPGDocument
             sSQL &= " WHERE CustomerOrder.ID = " & lCustomerOrderID
 
             Dim dtsDataSet As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
-            Dim myPDFViewer As PdfViewer
             Dim ms As MemoryStream
 
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataSet)
                 Case TrueFalseErrorType.Err
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, eMsgBoxStyle:=MsgBoxStyle.Critical)
+                    Return
                 Case TrueFalseErrorType.Dataset_Is_Empty
                     ' The message is shown only when no printer was supplied, so a caller passing
                     ' settings gets a silent return when the order has no guides.
@@ -472,6 +474,8 @@ Public Class clsEPGDocument
 
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, eMsgBoxStyle:=MsgBoxStyle.Critical)
+        Finally
+            If myPDFViewer IsNot Nothing Then myPDFViewer.Dispose()
         End Try
 
     End Sub
