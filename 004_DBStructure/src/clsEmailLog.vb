@@ -1277,7 +1277,7 @@ Public Class clsEmailLog
             EmailConsignmentNonScannedAlert = False
 
             Try
-                EmailConsignmentNonScannedAlert = CreateEmailLog(LANTAVIA.Enums.EnumEmailLogRunType.Consignment_NonScanAlert, typConsignmentID, _typConnection, LANTAVIA.Enums.EnumEmailLogDetailRunType.ManifestConsignmentNonScannedAlert, LANTAVIA.Enums.EnumEmailLogDetailRunType.ManifestConsignmentNonScannedAlert)
+                EmailConsignmentNonScannedAlert = CreateEmailLog(LANTAVIA.Enums.EnumEmailLogRunType.Consignment_NonScanAlert, typConsignmentID, _typConnection, LANTAVIA.Enums.EnumEmailLogDetailRunType.ManifestConsignmentNonScannedAlert, , LANTAVIA.Enums.EnumEmailLogDetailRunType.ManifestConsignmentNonScannedAlert)
             Catch ex As Exception
                 _typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
             End Try
@@ -1390,6 +1390,7 @@ Public Class clsEmailLog
                         For Each row As DataRow In dsConsignmentIDs.Tables(0).Rows
                             EmailConsignmentInTransitAlert(CLng(row("ConsignmentID")))
                         Next
+                        EmailManifestConsignmentsInTransitAlert = True
                         Exit Function
                 End Select
 
