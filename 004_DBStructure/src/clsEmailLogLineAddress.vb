@@ -94,6 +94,7 @@ Public Class clsEmailLogLineAddress
          sSQL = "DELETE FROM EmailLogLineAddress " &
                        "WHERE EmailLogLineID = " & typEmailLogLine.ID
          SaveEmailLogLineAddress = typConnection.dbcConnector.ExecTransaction(sSQL)
+         If Not SaveEmailLogLineAddress Then Exit Function
 
          ' With an empty Addresses list the line ends up with no address rows and the method
          ' returns True.
