@@ -27,7 +27,6 @@ Public Class clsEmailServer
         'since eventlog will read _sSMTPSERVER as it is null and thus re-read it from DB
         Try
 
-            If Not bOverride And _bInitialised Then Exit Sub
             If Not (bOverride = True _
                 Or (_dteLastInitialised < Now.AddHours(-1)) _
                 Or (_bInitialised = False)) Then Exit Sub
