@@ -151,6 +151,8 @@ Public Class clsEmail_ConsignPickupInTransitAlert
     ''' </summary>
     Public Function GetMailAttachments(typEmailLogLines As cls_EmailLogLines, typConnection As IConnectionVars) As List(Of Attachment)
         Dim arrAttachments As New List(Of Attachment)
+        Dim logicalFormManager As clsLANTAVIAForms = Nothing
+        Dim PreDeliverFormManager As clsLANTAVIAForms = Nothing
         Try
             Dim blnresult As Boolean = True    ' default to true, because from this point, I'm checking for fail
             Dim strAttachmentFileName As String = ""
@@ -158,15 +160,15 @@ Public Class clsEmail_ConsignPickupInTransitAlert
             Dim typLANTAVIAFormsEmailDefaults As cls_LANTAVIAFormsEmailDefaults
             Dim msPreDelivery As New MemoryStream
             strAttachmentFileName = typEmailLogLines.TextField3
-            ' An empty stored filename falls back to a fixed name. The suffix check is
-            ' case-sensitive, so "Note" becomes "Note.pdf" and "Note.PDF" becomes "Note.PDF.pdf".
+            ' An empty stored filename falls back to a fixed name. The suffix check ignores
+            ' case, so "Note" becomes "Note.pdf" and "Note.PDF" stays as it is.
             If strAttachmentFileName = "" Then
                 strAttachmentFileName = "Consignment.pdf"
             End If
-            If Not strAttachmentFileName.EndsWith(".pdf") Then
+            If Not strAttachmentFileName.ToUpper.EndsWith(".PDF") Then
                 strAttachmentFileName = strAttachmentFileName & ".pdf"
             End If
-            Dim logicalFormManager As New clsLANTAVIAForms(typConnection, enumLANTAVIAFormsReportItem.ConsignmentNote)
+            logicalFormManager = New clsLANTAVIAForms(typConnection, enumLANTAVIAFormsReportItem.ConsignmentNote)
             logicalFormManager.Criteria("ConsignmentID") = typEmailLogLines.RefID
             logicalFormManager.SetLegacyArguments(typEmailLogLines.RefID)
             logicalFormManager.ReportDestination = enumLANTAVIAFormsOutputDestination.Stream
@@ -211,7 +213,7 @@ Public Class clsEmail_ConsignPickupInTransitAlert
                     If Not strAttachmentFileName.EndsWith(".pdf") Then
                         strAttachmentFileName = strAttachmentFileName & ".pdf"
                     End If
-                    Dim PreDeliverFormManager As New clsLANTAVIAForms(typConnection, enumLANTAVIAFormsReportItem.PreDeliveryConfirmation)
+                    PreDeliverFormManager = New clsLANTAVIAForms(typConnection, enumLANTAVIAFormsReportItem.PreDeliveryConfirmation)
                     PreDeliverFormManager.Criteria("ConsignmentID") = typEmailLogLines.RefID
                     PreDeliverFormManager.Criteria("ManifestID") = typConsignment._DirectManifestID
                     PreDeliverFormManager.SetLegacyArguments(typEmailLogLines.RefID)
@@ -226,7 +228,6 @@ Public Class clsEmail_ConsignPickupInTransitAlert
                     msPreDelivery.Position = 0
                     attach = New Attachment(msPreDelivery, preDeliverydCt)
                     arrAttachments.Add(attach)
-                    PreDeliverFormManager.Dispose()
                 End If
                 ' This sits outside the pre-delivery check, so the instruction is appended
                 ' whenever the preference is Yes, even with no second form attached. The timestamp
@@ -239,11 +240,13 @@ Public Class clsEmail_ConsignPickupInTransitAlert
                 End If
                 clsConsignment.AddToConsignmentInstructions(typEmailLogLines.RefID, strInstruction, typConnection)
             End If
-            logicalFormManager.Dispose()
             blnresult = True    ' default to true, because from this point, I'm checking for fail
 
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, vbCritical)
+        Finally
+            If PreDeliverFormManager IsNot Nothing Then PreDeliverFormManager.Dispose()
+            If logicalFormManager IsNot Nothing Then logicalFormManager.Dispose()
         End Try
         Return arrAttachments
     End Function
