@@ -45,13 +45,13 @@ Public Class clsEmail_ConsignPreDelivery
             ' No receiver check is made here; with no receivers GetEmailLogLines returns an empty
             ' list.
             typEmailLogLines = GetEmailLogLines(typCNPreDeliv, typEmail_Receivers, typEmailTemplate, typEmailLogLine, typConnection)
-            blnResult = clsEmailLogLines.SaveOrUpdateEmailLogLines(typEmailLogLines, typConnection)
+            Dim blnSaved As Boolean = clsEmailLogLines.SaveOrUpdateEmailLogLines(typEmailLogLines, typConnection)
 
             typEmail_Receivers.Clear()
             typEmailLogLines.Clear()
             GC.Collect()
             GC.Collect()
-            blnResult = True
+            blnResult = blnSaved
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, vbCritical)
         End Try
@@ -157,6 +157,7 @@ Public Class clsEmail_ConsignPreDelivery
                 .ReportDestination = enumLANTAVIAFormsOutputDestination.Stream
                 .ReportStream = ms
                 blnresult = .Print
+                .Dispose()
             End With
 
             strAttachmentFileName = "Confirmation request.pdf"
