@@ -120,7 +120,7 @@ Public Class clsEmail_Consignment
 
             typConsignment = clsConsignment.GetConsignment(typEmailLogLine.RefID, typConnection, False, False)
             If typConsignment.ID < 1 Then
-                typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, New Exception(typConnection.chlHandler.GetMLMessage("EmailTemplate_23", New String() {typConsignment.ID})), MsgBoxStyle.Critical)
+                typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, New Exception(typConnection.chlHandler.GetMLMessage("EmailTemplate_23", New String() {typEmailLogLine.RefID})), MsgBoxStyle.Critical)
                 Exit Function
             End If
 
@@ -249,14 +249,17 @@ Public Class clsEmail_Consignment
 
                     Case EnumConsignmentEmailType.PICKUP_SENDER, EnumConsignmentEmailType.POD
                         Dim typLANTAVIAForms As New clsLANTAVIAForms(typConnection, enumLANTAVIAFormsReportItem.Schedule2013)
-                        typLANTAVIAForms.Criteria("ConsignmentID") = .RefID
-                        typLANTAVIAForms.SetLegacyArguments(.RefID)
-                        typLANTAVIAForms.ReportDestination = enumLANTAVIAFormsOutputDestination.Attachment
-                        ' The folder and name are joined with no separator, so sOutputFolder must
-                        ' already end with one.
-                        typLANTAVIAForms.ReportFilename = String.Concat(sOutputFolder, sAttachmentFilename)
-                        typLANTAVIAForms.Print()
-                        typLANTAVIAForms.Dispose()
+                        Try
+                            typLANTAVIAForms.Criteria("ConsignmentID") = .RefID
+                            typLANTAVIAForms.SetLegacyArguments(.RefID)
+                            typLANTAVIAForms.ReportDestination = enumLANTAVIAFormsOutputDestination.Attachment
+                            ' The folder and name are joined with no separator, so sOutputFolder must
+                            ' already end with one.
+                            typLANTAVIAForms.ReportFilename = String.Concat(sOutputFolder, sAttachmentFilename)
+                            typLANTAVIAForms.Print()
+                        Finally
+                            typLANTAVIAForms.Dispose()
+                        End Try
                         ' bPrint is set without a result from Print, so these types always get the
                         ' attachment added.
                         bPrint = True
