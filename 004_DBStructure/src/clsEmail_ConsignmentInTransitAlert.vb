@@ -163,9 +163,9 @@ Public Class clsEmail_ConsignmentInTransitAlert
             If clsClientPreferences.GetClientPrefDefaultID("ATTACH_CONSIGNMENT_TO_IN_TRANSIT_EMAIL", typConnection) = clsYesNoVar.Yes(typConnection) Then
                 PDFFilename = typEmailLogLines.TextField3
                 If PDFFilename = "" Then PDFFilename = "Consignment.pdf"
-                ' For example "CN123" becomes "CN123.pdf". The check is case-sensitive, so
-                ' "CN123.PDF" becomes "CN123.PDF.pdf".
-                If PDFFilename.EndsWith(".pdf") = False Then PDFFilename &= ".pdf"
+                ' For example "CN123" becomes "CN123.pdf". The check ignores case, so
+                ' "CN123.PDF" stays as it is.
+                If PDFFilename.ToUpper.EndsWith(".PDF") = False Then PDFFilename &= ".pdf"
 
                 Dim fConsignment As New clsLANTAVIAForms(typConnection, LANTAVIA.Enums.enumLANTAVIAFormsReportItem.TMSConsignmentDespatch)
                 fConsignment.Criteria("ConsignmentID") = typEmailLogLines.RefID
@@ -263,6 +263,7 @@ Public Class clsEmail_ConsignmentInTransitAlert
                     Else
 
                     End If
+                    fPreDelivery.Dispose()
                 End If
 
                 'Add the instructions to the Consignment
@@ -298,8 +299,7 @@ Public Class clsEmail_ConsignmentInTransitAlert
             sSQL += " FROM TMS_Consignment " & vbCrLf
             sSQL += " INNER JOIN CustomerOrder ON CustomerOrder.ID = TMS_Consignment.CustomerOrderID " & vbCrLf
             ' The LEFT JOIN still returns a row when the customer order has no stored document,
-            ' with an empty DocStorageID and Filename, so the function returns True. The caller
-            ' then opens the bare documents folder, which fails and is only logged. No customer
+            ' with an empty DocStorageID and Filename, so the function returns False. No customer
             ' order means no row and False. With several documents only the first row is used, and
             ' there is no ORDER BY.
             sSQL += " LEFT JOIN DocumentStorage DOC ON DOC.ReferenceID = CustomerOrder.ID AND Doc.ReferenceTypeID = (SELECT ID FROM Param WHERE Param = 'DOC_STORAGE_REF_TYPE' AND Param.Code = 'CUSTOMER_ORDER' )" & vbCrLf
@@ -312,7 +312,7 @@ Public Class clsEmail_ConsignmentInTransitAlert
                 Case LANTAVIA.Enums.TrueFalseErrorType.False_
                     sTPIFileName = ds.Tables(0).Rows(0).Item("FileName").ToString()
                     sTPIDocumentID = ds.Tables(0).Rows(0).Item("DocStorageID").ToString()
-                    bReturn = True
+                    bReturn = (sTPIDocumentID <> "")
                 Case LANTAVIA.Enums.TrueFalseErrorType.Error_
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, _
                                                          typConnection.dbcConnector.GetErrorException, _
