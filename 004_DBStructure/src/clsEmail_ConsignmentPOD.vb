@@ -162,10 +162,10 @@ Public Class clsEmail_ConsignmentPOD
                         sFilenamePOD = Path.GetFileName(sFilenamePOD)
                     End If
                     ' A name without ".pdf" gets it appended, e.g. "Delivery" becomes
-                    ' "Delivery.pdf" and "ab" becomes "ab.pdf". The test is case-sensitive, so
-                    ' "X.PDF" becomes "X.PDF.pdf".
+                    ' "Delivery.pdf" and "ab" becomes "ab.pdf". The test ignores case, so
+                    ' "X.PDF" stays as it is.
                     If Len(sFilenamePOD) > 4 Then
-                        If Right(sFilenamePOD, 4) <> ".pdf" Then
+                        If UCase(Right(sFilenamePOD, 4)) <> ".PDF" Then
                             sFilenamePOD &= ".pdf"
                         End If
                     Else
@@ -174,6 +174,7 @@ Public Class clsEmail_ConsignmentPOD
 
                     ' Failures while copying the POD image are dropped here so the report and
                     ' photos below are still gathered.
+                    Dim fstream1 As FileStream = Nothing
                     Try
 
 
@@ -188,7 +189,7 @@ Public Class clsEmail_ConsignmentPOD
 
                         ' sOutputFolder must end with a separator, because file names are appended
                         ' to it directly.
-                        Dim fstream1 As New FileStream(sOutputFolder & sFilenamePOD, FileMode.Create)
+                        fstream1 = New FileStream(sOutputFolder & sFilenamePOD, FileMode.Create)
                         Dim binaryWriter1 As New BinaryWriter(fstream1)
 
 
@@ -222,6 +223,8 @@ Public Class clsEmail_ConsignmentPOD
 
                         typMailAttachments.Add(New Attachment(sOutputFolder & sFilenamePOD))
                     Catch ex As Exception
+                    Finally
+                        If fstream1 IsNot Nothing Then fstream1.Close()
                     End Try
 
                 End If
@@ -266,12 +269,16 @@ Public Class clsEmail_ConsignmentPOD
                     ' Photos are always read through GetFile from the local file system, unlike
                     ' the POD image.
                     typFileStruct1 = GetFile(phot.FileName, typConnection)
+                    If typFileStruct1.FileContent Is Nothing Then Continue For
                     Dim sCurrFilename As String = Path.GetFileName(phot.FileName)
                     Dim fstream1 As New FileStream(sOutputFolder & sCurrFilename, FileMode.Create)
                     Dim binaryWriter1 As New BinaryWriter(fstream1)
-                    binaryWriter1.Write(typFileStruct1.FileContent)
-                    binaryWriter1.Close()
-                    fstream1.Close()
+                    Try
+                        binaryWriter1.Write(typFileStruct1.FileContent)
+                    Finally
+                        binaryWriter1.Close()
+                        fstream1.Close()
+                    End Try
                     typMailAttachments.Add(New Attachment(sOutputFolder & sCurrFilename))
                 Next
 
