@@ -59,6 +59,7 @@ Public Class clsEmail_CustomerOrder
     ''' </summary>
     Public Shared Function GetMailAttachments(typEmailLogLines As cls_EmailLogLines, typConnection As IConnectionVars) As List(Of Attachment)
         Dim listAttachment As New List(Of Attachment)
+        Dim PrintCustomerOrder As clsLANTAVIAForms = Nothing
         Try
             Dim msCustomerOrderReport As New IO.MemoryStream
 
@@ -73,7 +74,7 @@ Public Class clsEmail_CustomerOrder
             ' EndsWith is case-sensitive here: "Docket.PDF" becomes "Docket.PDF.pdf".
             If Not strReportName.EndsWith(".pdf") Then strReportName &= ".pdf"
 
-            Dim PrintCustomerOrder As New clsLANTAVIAForms(typConnection, EnumLANTAVIAFormsReportItem.CustomerOrder, EnumLANTAVIAFormsOutputDestination.EmailAttachment)
+            PrintCustomerOrder = New clsLANTAVIAForms(typConnection, EnumLANTAVIAFormsReportItem.CustomerOrder, EnumLANTAVIAFormsOutputDestination.EmailAttachment)
             PrintCustomerOrder.Criteria("CustomerOrderID") = typEmailLogLines.RefID
             PrintCustomerOrder.SetLegacyArguments(typEmailLogLines.RefID)
             PrintCustomerOrder.ReportDestination = EnumLANTAVIAFormsOutputDestination.EmailAttachment
@@ -100,10 +101,10 @@ Public Class clsEmail_CustomerOrder
                 listAttachment.Add(CustomerOrderAttachment)
             End If
 
-            PrintCustomerOrder.Dispose()
-
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, vbCritical)
+        Finally
+            If PrintCustomerOrder IsNot Nothing Then PrintCustomerOrder.Dispose()
         End Try
 
         Return listAttachment
