@@ -114,8 +114,6 @@ Public Class clsEmail_DataWizard
             System.GC.Collect()
             System.GC.Collect()
 
-            blnSuccess = True
-
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex)
         End Try
