@@ -367,7 +367,7 @@ Public Class clsEmail_Invoice
             ' file at sOutputFolder & sFilename instead.
             If strPDFContents IsNot Nothing AndAlso strPDFContents.Length = 0 Then
                 strPDFContents = Nothing
-            Else
+            ElseIf strPDFContents IsNot Nothing Then
                 strPDFContents.Position = 0
             End If
 
