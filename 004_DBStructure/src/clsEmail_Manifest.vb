@@ -66,12 +66,15 @@ Public Class clsEmail_Manifest
             '' Load settings from the DB defaults - by default the consignment reports are not printed.
             If Val(objDefaults.GetValue("SHOW_PRINT_DRIVER_MANIFEST", EnumReturnValue.Value)) = clsYesNoVar.Yes(typConnection) Then
                 Dim typReport As New clsLANTAVIAForms(typConnection, enumLANTAVIAFormsReportItem.Driver_Manifest, enumLANTAVIAFormsOutputDestination.PDF_Filestream)
-                typReport.Criteria("ManifestID") = lManifestID
-                ' Both manifest variants write to the base name plus ".PDF". That file is the
-                ' merge target for the labels and the file that gets attached.
-                typReport.ReportFilename = PDFGuid & ".PDF"
-                typReport.Print()
-                typReport.Dispose()
+                Try
+                    typReport.Criteria("ManifestID") = lManifestID
+                    ' Both manifest variants write to the base name plus ".PDF". That file is the
+                    ' merge target for the labels and the file that gets attached.
+                    typReport.ReportFilename = PDFGuid & ".PDF"
+                    typReport.Print()
+                Finally
+                    typReport.Dispose()
+                End Try
             Else
                 'Print new Manifest Report with returns barcode and name
                 clsPrintManifest.PrintManifestLANTAVIAForm(typConnection, eJobType, lManifestID, False, Nothing, True, PDFGuid & ".PDF")
@@ -81,28 +84,31 @@ Public Class clsEmail_Manifest
             If bDefaultOnly And lstConsignmentIDs.Count > 0 Then
 
                 Dim typReport As New clsLANTAVIAForms(typConnection, enumLANTAVIAFormsReportItem.CMR_Label) With {.ReportDestination = enumLANTAVIAFormsOutputDestination.PDF_Filestream}
-                Dim iCtr As Long = 1
-                Dim bFirst As Boolean = False
-                For Each lngNum In lstConsignmentIDs
-                    typReport.Criteria("ConsignmentID") = lngNum
-                    typReport.SetLegacyArguments(lngNum)
-                    ' Each label gets its own numbered file starting at 1, for example
-                    ' "Out\M42_Consignment_1.PDF", before being merged.
-                    Dim psFileNameTmp As String = PDFGuid & "_Consignment_" & iCtr & ".PDF"
-                    typReport.ReportFilename = psFileNameTmp
-                    bDefaultOnly = typReport.Print()
-                    If Not bDefaultOnly Then
-                        Exit For
-                    End If
+                Try
+                    Dim iCtr As Long = 1
+                    Dim bFirst As Boolean = False
+                    For Each lngNum In lstConsignmentIDs
+                        typReport.Criteria("ConsignmentID") = lngNum
+                        typReport.SetLegacyArguments(lngNum)
+                        ' Each label gets its own numbered file starting at 1, for example
+                        ' "Out\M42_Consignment_1.PDF", before being merged.
+                        Dim psFileNameTmp As String = PDFGuid & "_Consignment_" & iCtr & ".PDF"
+                        typReport.ReportFilename = psFileNameTmp
+                        bDefaultOnly = typReport.Print()
+                        If Not bDefaultOnly Then
+                            Exit For
+                        End If
 
-                    'Add CMR Labels to end of Manifest
-                    bDefaultOnly = clsCommonFunctions.MergePDFFiles("", psFileNameTmp, PDFGuid & ".PDF", bFirst, typConnection)
-                    If Not bDefaultOnly Then
-                        Exit For
-                    End If
-                    iCtr += 1
-                Next
-                typReport.Dispose()
+                        'Add CMR Labels to end of Manifest
+                        bDefaultOnly = clsCommonFunctions.MergePDFFiles("", psFileNameTmp, PDFGuid & ".PDF", bFirst, typConnection)
+                        If Not bDefaultOnly Then
+                            Exit For
+                        End If
+                        iCtr += 1
+                    Next
+                Finally
+                    typReport.Dispose()
+                End Try
             End If
 
 
