@@ -121,7 +121,7 @@ Public Class clsEmail_ManifestConsignmentNonScannedAlert
 
                 ' A blank address is reported and skipped, and the remaining receivers are still
                 ' added.
-                If typEmail.EmailAddress.Trim = "" Then
+                If Trim(typEmail.EmailAddress) = "" Then
                     typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, New Exception(typConnection.chlHandler.GetMLMessage("EmailTemplate_46", typManifest.ManifestNumber)), MsgBoxStyle.Critical)
                 Else
                     ' PUT EMAIL WITH STATUS AND NO DETAIL LINE
@@ -223,6 +223,7 @@ Public Class clsEmail_ManifestConsignmentNonScannedAlert
                 GetMailAttachment.Add(a)
 
             End If
+            frm.Dispose()
             GC.Collect()
             GC.Collect()
 
