@@ -118,9 +118,9 @@ Public Class clsEmail_Notifications
 
                     ' Adding extension to Filename in order to attach it
                     .TextField3 = clsEmail_Common.ReplaceHashValues(typEmailTemplate.Filename, objHashTable, typConnection)
-                    ' An empty name stays empty, so nothing is named. The check is case-sensitive,
-                    ' so "Report.PDF" becomes "Report.PDF.pdf".
-                    If Not .TextField3 = "" AndAlso Not .TextField3.EndsWith(".pdf") Then
+                    ' An empty name stays empty, so nothing is named. The check ignores case, so
+                    ' "Report.PDF" stays as it is.
+                    If Not .TextField3 = "" AndAlso Not .TextField3.ToUpper.EndsWith(".PDF") Then
                         .TextField3 &= ".pdf"
                     End If
 
@@ -245,8 +245,11 @@ Public Class clsEmail_Notifications
                     ' The generic export works on the event's ReferenceID, so RefID is swapped for
                     ' that call and restored afterwards.
                     typEmailLogLines.RefID = typEvent.ReferenceID
-                    GetNotificationMailAttachment.AddRange(emailGeneric.GetMailAttachments(typEmailLogLines, typConnection, sOutputPath))
-                    typEmailLogLines.RefID = orgRefId
+                    Try
+                        GetNotificationMailAttachment.AddRange(emailGeneric.GetMailAttachments(typEmailLogLines, typConnection, sOutputPath))
+                    Finally
+                        typEmailLogLines.RefID = orgRefId
+                    End Try
                 End Using
             End If
 
