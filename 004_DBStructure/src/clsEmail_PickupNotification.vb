@@ -26,7 +26,7 @@ Public Class clsEmail_PickupNotification
             ' An ID below 1 means no consignment was found for RefID. The error is logged and
             ' False is returned.
             If typConsignment.ID < 1 Then
-                typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, New Exception(typConnection.chlHandler.GetMLMessage("EmailTemplate_23", typConsignment.ID)))
+                typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, New Exception(typConnection.chlHandler.GetMLMessage("EmailTemplate_23", typEmailLogLine.RefID)))
                 Exit Try
             End If
 
@@ -133,6 +133,7 @@ Public Class clsEmail_PickupNotification
                 Dim oData As Attachment = New Attachment(stmStream, oContentType)
                 lstAttachments.Add(oData)
             End If
+            oForm.Dispose()
             GC.Collect()
             GC.Collect()
         Catch ex As Exception
