@@ -26,12 +26,12 @@ Public Class clsEmail_PreDeliveryConfirmation
             typEmailReceivers = GetPreDeliveryConfirmation_ReceiverEmail(typPDConfirm, typConnection, typEmailTemplate.ReceiverEmailTypeID)
             typEmailLogLines = GetEmailLogLines(typPDConfirm, typEmailReceivers, typEmailTemplate, typEmailLogLine, typConnection)
 
-            CreateEmail = clsEmailLogLines.SaveOrUpdateEmailLogLines(typEmailLogLines, typConnection)
+            Dim bSaved As Boolean = clsEmailLogLines.SaveOrUpdateEmailLogLines(typEmailLogLines, typConnection)
             typEmailReceivers.Clear()
             typEmailLogLines.Clear()
             GC.Collect()
             GC.Collect()
-            CreateEmail = True
+            CreateEmail = bSaved
         Catch ex As Exception
             ' Errors go to the handler and are not rethrown. If the failure comes before the
             ' final assignment, the function returns False.
@@ -126,9 +126,9 @@ Public Class clsEmail_PreDeliveryConfirmation
                     ' TextField3 holds the translated filename set when the log line was
                     ' built. Blank falls back to the default name.
                     If attachFilename.Trim = "" Then attachFilename = "Confirmation request.pdf"
-                    ' EndsWith is case-sensitive. "Confirm 12" becomes "Confirm 12.pdf", and
-                    ' "Confirm.PDF" becomes "Confirm.PDF.pdf".
-                    If Not attachFilename.EndsWith(".pdf") Then attachFilename = attachFilename + ".pdf"
+                    ' The check ignores case. "Confirm 12" becomes "Confirm 12.pdf", and
+                    ' "Confirm.PDF" stays as it is.
+                    If Not attachFilename.ToUpper.EndsWith(".PDF") Then attachFilename = attachFilename + ".pdf"
                     attachFilemime = "application/pdf"
 
                     ' When the client preference is Yes, the report goes into the body as HTML
@@ -142,6 +142,7 @@ Public Class clsEmail_PreDeliveryConfirmation
                             .Criteria("SenderReceiverID") = typPreDeliveryConfirmation.SenderReceiverID
                             .ReportStream = mStream_GoodsReceiptNotesEvacReceive
                             bApplied = .Print
+                            .Dispose()
                         End With
                         ' Rewind before reading, so ReadToEnd starts at the first byte of the
                         ' rendered HTML whatever position Print left the stream at.
@@ -176,6 +177,7 @@ Public Class clsEmail_PreDeliveryConfirmation
                                 Dim subPDFdata As New Net.Mail.Attachment(mStream_PreDeliveryConfirmation, contentDispositionPDF)
                                 GetMailAttachment.Add(subPDFdata)
                             End If
+                            .Dispose()
                         End With
 
                     Else
@@ -207,6 +209,7 @@ Public Class clsEmail_PreDeliveryConfirmation
                                     GetMailAttachment.Add(subPDFdata)
                                 End If
                             End If
+                            .Dispose()
                         End With
                     End If
             End Select
