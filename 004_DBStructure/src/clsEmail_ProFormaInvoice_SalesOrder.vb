@@ -21,7 +21,7 @@ Public Class clsEmail_ProFormaInvoice_SalesOrder
             ' A missing sales order is reported with EmailTemplate_41, and the function
             ' returns False.
             If typSalesOrder.ID < 1 Then
-                typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod().Name, New Exception(typConnection.chlHandler.GetMLMessage("EmailTemplate_41", {typSalesOrder.ID})), MsgBoxStyle.Critical)
+                typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod().Name, New Exception(typConnection.chlHandler.GetMLMessage("EmailTemplate_41", {typEmailLogLine.RefID})), MsgBoxStyle.Critical)
                 Exit Function
             End If
             ' Get template for proforma invoice
@@ -89,6 +89,7 @@ Public Class clsEmail_ProFormaInvoice_SalesOrder
             Next
 
         Catch ex As Exception
+            GetEmailLogLines.Clear()
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try
     End Function
