@@ -148,7 +148,7 @@ Public Class clsEmail_RemittanceAdvice
             Dim strFileName As String = typEmailLogLines.TextField3
             Dim mem As IO.MemoryStream = clsCreditorPayment.GetRemittancePDFStream(typEmailLogLines.RefID, typConnection)
 
-            If mem.Equals(New IO.MemoryStream) Then Exit Try
+            If mem Is Nothing OrElse mem.Length = 0 Then Exit Try
 
             ' Rewinds so the attachment reads the PDF from its first byte.
             mem.Position = 0
