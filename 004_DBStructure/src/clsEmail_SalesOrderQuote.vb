@@ -24,9 +24,9 @@ Public Class clsEmail_SalesOrderQuote
             Dim typEmailTemplate As New cls_EmailDocumentTemplate
             Dim typSalesOrderQuote As cls_SalesOrder = clsSalesOrder_Quote.GetSalesOrder(typEmailLogLine.RefID, typConnection, False)
 
-            ' An ID below 1 means no order was found for RefID, and the message shows that ID.
+            ' An ID below 1 means no order was found for RefID, and the message shows RefID.
             If typSalesOrderQuote.ID < 1 Then
-                typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, New Exception(typConnection.chlHandler.GetMLMessage("EmailTemplate_41", {typSalesOrderQuote.ID})), MsgBoxStyle.Critical)
+                typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, New Exception(typConnection.chlHandler.GetMLMessage("EmailTemplate_41", {typEmailLogLine.RefID})), MsgBoxStyle.Critical)
                 Exit Try
             End If
 
@@ -156,14 +156,17 @@ Public Class clsEmail_SalesOrderQuote
             lngID = typEmailLogLines.RefID
             strFileName = typEmailLogLines.TextField3
             Dim lantaviaForms As New clsLANTAVIAForms(typConnection, enumLANTAVIAFormsReportItem.Quotation)
-            lantaviaForms.Criteria.Item("ID") = lngID
-            lantaviaForms.ReportDestination = enumLANTAVIAFormsOutputDestination.ExportPDF
-            lantaviaForms.ReportFilename = sOutputFolder & strFileName
-            ' The same target is passed twice: once as the full path and once split into folder
-            ' and file name.
-            lantaviaForms.SetLegacyArguments(lngID, sOutputFolder, strFileName)
-            lantaviaForms.Print()
-            lantaviaForms.Dispose()
+            Try
+                lantaviaForms.Criteria.Item("ID") = lngID
+                lantaviaForms.ReportDestination = enumLANTAVIAFormsOutputDestination.ExportPDF
+                lantaviaForms.ReportFilename = sOutputFolder & strFileName
+                ' The same target is passed twice: once as the full path and once split into folder
+                ' and file name.
+                lantaviaForms.SetLegacyArguments(lngID, sOutputFolder, strFileName)
+                blnPrinted = lantaviaForms.Print()
+            Finally
+                lantaviaForms.Dispose()
+            End Try
 
             If blnPrinted = True Then
                 Dim attachment As New Net.Mail.Attachment(sOutputFolder & strFileName)
