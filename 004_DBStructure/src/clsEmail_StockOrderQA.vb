@@ -110,7 +110,7 @@ HereExit:
                 ' "QA_<<X>>" with X = 17 gives "QA_17.pdf".
                 .TextField3 = clsEmail_Common.ReplaceHashValues(typEmailTemplate.Filename, htbFields, typConnection)
                 If .TextField3 <> "" Then
-                    If .TextField3.EndsWith(".pdf") = False Then .TextField3 &= ".pdf"
+                    If .TextField3.ToUpper.EndsWith(".PDF") = False Then .TextField3 &= ".pdf"
                 End If
                 .SendAsOneEmail = typEmailTemplate.SendAsOneEmail
             End With
@@ -137,6 +137,7 @@ HereExit:
     ''' </summary>
     Public Function GetMailAttachments(ByVal typEmailLogLines As LANTAVIA.Entities.cls_EmailLogLines, ByVal typConnection As IConnectionVars, Optional ByVal sOutputPath As String = "") As List(Of System.Net.Mail.Attachment)
         Dim typMailAttachments As New List(Of System.Net.Mail.Attachment)
+        Dim typLANTAVIAForms As clsLANTAVIAForms = Nothing
         Try
             Dim sFilename As String = ""
 
@@ -163,7 +164,7 @@ HereExit:
             End If
             ' This check ignores case, so a stored name ending in ".PDF" gets no second extension.
             If sFilename.ToUpper.EndsWith(".PDF") = False Then sFilename &= ".pdf"
-            Dim typLANTAVIAForms As New clsLANTAVIAForms(typConnection, LANTAVIAFormsReportItem)
+            typLANTAVIAForms = New clsLANTAVIAForms(typConnection, LANTAVIAFormsReportItem)
             typLANTAVIAForms.Criteria(setCriteria) = typEmailLogLines.RefID
 
             typLANTAVIAForms.SetLegacyArguments(typEmailLogLines.RefID, sOutputPath & sFilename)
@@ -185,9 +186,10 @@ HereExit:
             Dim typMailAttachment As New System.Net.Mail.Attachment(msPDFImage, typContentType)
             typMailAttachments.Add(typMailAttachment)
 
-            typLANTAVIAForms.Dispose()
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        Finally
+            If typLANTAVIAForms IsNot Nothing Then typLANTAVIAForms.Dispose()
         End Try
 HereExit:
         Return typMailAttachments
