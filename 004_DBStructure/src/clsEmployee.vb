@@ -99,7 +99,9 @@ Public Class clsEmployee
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException)
             End If
         Catch ex As Exception
+            typConnection.dbcConnector.RollbackTransaction()
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex)
+            bReturn = False
         End Try
         Return bReturn
     End Function
