@@ -214,12 +214,13 @@ Public Class clsEvent
                 Case TrueFalseErrorType.Error_
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 Case TrueFalseErrorType.False_
+                    bSuccess = True
                     For Each drwRow As DataRow In dtsDataset.Tables(0).Rows
                         Dim eventGuid As Guid = Guid.NewGuid
                         lConsignmentID = drwRow("ConsignmentID")
                         Dim lCNItemLineID As Long = drwRow("CNItemLineID")
 
-                        CreateConsignmentEvent(eventType, lConsignmentID, lCNItemLineID, lManifestID, eventGuid, typConnection, bWithinTransaction)
+                        If Not CreateConsignmentEvent(eventType, lConsignmentID, lCNItemLineID, lManifestID, eventGuid, typConnection, bWithinTransaction) Then bSuccess = False
                     Next
                 Case TrueFalseErrorType.True_
                     'Nothing found
@@ -715,8 +716,8 @@ Public Class clsEvent
             ' package on the manifest.
             If lTransportPackageID > 0 OrElse (lConsignmentID = 0 AndAlso lTransportPackageID = 0) Then 'Package
                 ' UNION ALL is only added when both halves are built, which is the case where both
-                ' IDs are 0.
-                If lConsignmentID = 0 AndAlso lTransportPackageID = 0 Then sbSQL &= " UNION ALL "
+                ' IDs are 0 or both are above 0.
+                If sbSQL.Length > 0 Then sbSQL &= " UNION ALL "
                 sbSQL &= " SELECT DISTINCT TMS_TransportPackageLine.ConsignmentID, TMS_TransportPackageLine.CNItemLineID "
                 sbSQL &= " FROM TMS_ManifestLine "
                 sbSQL &= " INNER JOIN TMS_TransportPackageLine ON TMS_TransportPackageLine.TransportPackageID = TMS_ManifestLine.TransportPackageID "
@@ -776,8 +777,8 @@ Public Class clsEvent
             End If
             If lTransportPackageID > 0 OrElse (lConsignmentID = 0 AndAlso lTransportPackageID = 0) Then 'Package
                 ' UNION ALL is only added when both halves are built, which is the case where both
-                ' IDs are 0.
-                If lConsignmentID = 0 AndAlso lTransportPackageID = 0 Then sbSQL &= " UNION ALL "
+                ' IDs are 0 or both are above 0.
+                If sbSQL.Length > 0 Then sbSQL &= " UNION ALL "
                 sbSQL &= " SELECT DISTINCT TMS_TransportPackageLine.ConsignmentID, TMS_TransportPackageLine.CNItemLineID FROM TMS_ManifestLine"
                 sbSQL &= " INNER JOIN TMS_TransportPackageLine ON TMS_TransportPackageLine.TransportPackageID = TMS_ManifestLine.TransportPackageID "
                 sbSQL &= " WHERE TMS_ManifestLine.ManifestID = " & lManifestID
