@@ -352,6 +352,7 @@ Public Class clsEventFieldAvailable
 	Public Shared Sub UpdateAvailableFieldsFromGridConfigData(ByVal lEventTypeID As Long, _
 	 ByVal typConnection As IConnectionVars)
 		Dim bOK As Boolean = True
+		Dim bTransactionBegun As Boolean = False
 
 		Try
 			' The event is used only to carry the event type into GetNotificationDataForEvent; it
@@ -402,6 +403,7 @@ Public Class clsEventFieldAvailable
 			' All inserts and deletes run in this one transaction. Each call passes True, so none
 			' of them commits on its own.
 			typConnection.dbcConnector.BeginTransaction()
+			bTransactionBegun = True
 			For Each x In lstAvailables
 				If x._Inserted Then
 					' After the first failure, the later inserts and deletes are skipped and the
@@ -418,17 +420,15 @@ Public Class clsEventFieldAvailable
 					End If
 				End If
 			Next
-			If bOK Then
-				typConnection.dbcConnector.CommitTransaction()
-			Else
+			If bOK Then bOK = typConnection.dbcConnector.CommitTransaction()
+			If Not bOK Then
 				typConnection.dbcConnector.RollbackTransaction()
 				typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
 				typConnection.dbcConnector.ClearErrorException()
 			End If
 			
 		Catch ex As Exception
-			typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
-			typConnection.dbcConnector.RollbackTransaction()
+			If bTransactionBegun Then typConnection.dbcConnector.RollbackTransaction()
 			typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
 		End Try
 	End Sub
