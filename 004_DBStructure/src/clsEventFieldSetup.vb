@@ -51,7 +51,8 @@ Public Class clsEventFieldSetup
             If Not bInTransaction Then typConnection.dbcConnector.BeginTransaction()
 
             Dim sSQL As String = GetSQL_Insert_EventFieldSetup(typEventFieldSetup, typConnection)
-            InsertEventFieldSetup = typConnection.dbcConnector.ExecTransaction(sSQL)
+            ' The builder's fallback statement writes no row, so it counts as a failed insert.
+            InsertEventFieldSetup = Not sSQL.StartsWith("EXEC LogCriticalError ", StringComparison.Ordinal) AndAlso typConnection.dbcConnector.ExecTransaction(sSQL)
 
             If InsertEventFieldSetup AndAlso Not bInTransaction Then InsertEventFieldSetup = typConnection.dbcConnector.CommitTransaction()
 
