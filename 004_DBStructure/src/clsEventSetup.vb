@@ -46,6 +46,7 @@ Public Class clsEventSetup
 					typType.FieldSeparator = CStr(.Item("FieldSeparator"))
 					typType.FileIncludesHeaders = CInt(.Item("FileIncludesHeaders"))
 					typType.Active = CInt(.Item("Active"))
+					typType.TemplateID = CLng(.Item("TemplateID"))
 					typType.EmailTemplateID = CLng(.Item("EmailTemplateID"))
 					typType.SMSTemplateID = CLng(.Item("SMSTemplateID"))
 					typType.APIKey = .Item("APIKey").ToString()
