@@ -137,14 +137,17 @@ Public Class clsEventSetupTemplate
     Public Shared Function SaveEventSetupTemplate(ByVal typEventSetupTemplate As cls_EventSetupTemplate, ByVal typConnection As IConnectionVars, ByVal bInTransaction As Boolean) As Boolean
         Dim bReturnCode As Boolean = False
         Try
-            Dim typTemp As cls_EventSetupTemplate = GetEventSetupTemplate(typEventSetupTemplate.ID, typConnection)
-            ' This relies on the look-up returning a new, empty instance when no row has that ID,
-            ' so an ID of 0 here means insert and anything else means update.
-            If typTemp.ID = 0 Then
-                bReturnCode = InsertEventSetupTemplate(typEventSetupTemplate, typConnection, bInTransaction)
-            Else
-                bReturnCode = UpdateEventSetupTemplate(typEventSetupTemplate, typConnection, bInTransaction)
-            End If
+            Dim dtsTemp As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_EventSetupTemplate(typConnection, " WHERE [ID] = " & typEventSetupTemplate.ID))
+            ' No row with that ID means insert and a row means update. A failed look-up is
+            ' reported and nothing is saved.
+            Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsTemp)
+                Case TrueFalseErrorType.ErrorOccurred
+                    typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                Case TrueFalseErrorType.True
+                    bReturnCode = InsertEventSetupTemplate(typEventSetupTemplate, typConnection, bInTransaction)
+                Case TrueFalseErrorType.False
+                    bReturnCode = UpdateEventSetupTemplate(typEventSetupTemplate, typConnection, bInTransaction)
+            End Select
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try
