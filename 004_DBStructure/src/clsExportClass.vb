@@ -112,6 +112,12 @@ Public Class clsExportClass
                 dtsDataSet = DirectCast(dgrGrid.DataSource, DataSet)
                 dtaView = New DataView(dtsDataSet.Tables(0))
             End If
+            If dtaView Is Nothing Then
+                System.Windows.Forms.MessageBox.Show("Grid datasource is not a supported one for exporting.")
+                objObjectStream.Close()
+                objObjectStream = Nothing
+                Exit Sub
+            End If
             'write header line
             For Each clmColumn As DevExpress.XtraGrid.Columns.GridColumn In CType(dgrGrid.MainView, XtraDBGridView).Columns
                 If clmColumn.Visible Then
@@ -121,7 +127,7 @@ Public Class clsExportClass
                 End If
             Next clmColumn
             ' Every included column adds a trailing tab, and the last one is trimmed here.
-            If strHeader.Substring(strHeader.Length - 1) = vbTab Then
+            If strHeader.EndsWith(vbTab) Then
                 strHeader = strHeader.Substring(0, strHeader.Length - 1)
             End If
             objObjectStream.WriteLine(strHeader)
@@ -169,7 +175,7 @@ Public Class clsExportClass
                             End If
                         End If
                     Next clmColumn
-                    If strLine.Substring(strLine.Length - 1) = vbTab Then
+                    If strLine.EndsWith(vbTab) Then
                         strLine = strLine.Substring(0, strLine.Length - 1)
                     End If
                     objObjectStream.WriteLine(strLine)
