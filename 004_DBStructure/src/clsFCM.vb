@@ -25,8 +25,8 @@ Public Class clsFCM
     Private Shared Function GetHeader(ByVal typFCMFile As cls_FCM_File, ByVal iCounter As Integer, ByVal typConnection As IConnectionVars) As StringBuilder
 
         ' Record layout: "N", type "T", "AU01", invoice number in 10 characters, date as yyyyMMdd,
-        ' net amount, "AUD", gross amount, tax amount. On an exception the partly built line is
-        ' still returned.
+        ' net amount, "AUD", gross amount, tax amount. On an exception the error is reported and
+        ' passed on to the caller.
         Dim sbdString As New StringBuilder
 
         Try
@@ -49,6 +49,7 @@ Public Class clsFCM
         Catch ex As Exception
 
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+            Throw
 
         End Try
 
@@ -170,8 +171,8 @@ Public Class clsFCM
 
         ' Sets the export name, for example sRegisterNo "1234" gives "FCM_1234.txt". Lines are
         ' appended to the existing FileContent, so content already there is kept, and a second
-        ' call writes every invoice again. Success is reported even when GetHeader or GetDetail
-        ' handled an error of their own.
+        ' call writes every invoice again. Success is reported even when GetDetail handled an
+        ' error of its own; an error in GetHeader makes the result False.
         Dim iHeaderCounter As Integer
         Dim sbdData As StringBuilder
         Dim blnSuccess As Boolean = False
