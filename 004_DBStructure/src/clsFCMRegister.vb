@@ -281,6 +281,8 @@ Public Class clsFCMRegister
 
                 writer.Close()
 
+                bReturnValue = True
+
             End If
 
         Catch Ex As Exception
@@ -471,7 +473,7 @@ Public Class clsFCMRegister
 
             End If
 
-            SaveFCMFile(sFCMFile, sFCMfilename, typConnection)
+            bReturnValue = SaveFCMFile(sFCMFile, sFCMfilename, typConnection)
 
         Catch Ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod().Name, Ex, MsgBoxStyle.Critical)
