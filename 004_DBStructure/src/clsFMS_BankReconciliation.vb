@@ -1,5 +1,6 @@
 Option Strict On
 
+Imports System.Globalization
 Imports System.Reflection
 Imports CentralHandlerLibrary
 Imports DBConnector
@@ -87,6 +88,9 @@ Public Class clsFMS_BankReconciliation
         Try
             Dim sSQL As String = ""
             sSQL = GetSQL_Update_FMS_BankReconciliation(typFMS_BankReconciliation, typConnection)
+            If sSQL = "" Then
+                Return False
+            End If
             ' Returns True only when ExecSQL succeeds.
             If typConnection.dbcConnector.ExecSQL(sSQL) Then
                 UpdateFMS_BankReconciliation = True
@@ -168,8 +172,8 @@ Public Class clsFMS_BankReconciliation
                 GetSQL_Insert_FMS_BankReconciliation += ",  @StatementNo "
                 GetSQL_Insert_FMS_BankReconciliation += ", " & typConnection.dbcConnector.Str2SQL(.StatementNo)
                 GetSQL_Insert_FMS_BankReconciliation += ", " & typConnection.dbcConnector.Date2SQL(.StatementDate)
-                GetSQL_Insert_FMS_BankReconciliation += ", " & .OpeningBalance
-                GetSQL_Insert_FMS_BankReconciliation += ", " & .ClosingBalance
+                GetSQL_Insert_FMS_BankReconciliation += ", " & .OpeningBalance.ToString(CultureInfo.InvariantCulture)
+                GetSQL_Insert_FMS_BankReconciliation += ", " & .ClosingBalance.ToString(CultureInfo.InvariantCulture)
                 GetSQL_Insert_FMS_BankReconciliation += ", " & .BankAccountID
                 ' CreatedDate and LastUpdated both take the server time. The user columns take
                 ' chlHandler.UserID. Any values already on the object for these four fields are
@@ -180,8 +184,8 @@ Public Class clsFMS_BankReconciliation
                 GetSQL_Insert_FMS_BankReconciliation += ", " & typConnection.chlHandler.UserID
                 GetSQL_Insert_FMS_BankReconciliation += ", " & .StatusID
                 GetSQL_Insert_FMS_BankReconciliation += ", " & typConnection.dbcConnector.Date2SQL(.OpeningDate)
-                GetSQL_Insert_FMS_BankReconciliation += ", " & .BankDeposits
-                GetSQL_Insert_FMS_BankReconciliation += ", " & .BankWithdrawals
+                GetSQL_Insert_FMS_BankReconciliation += ", " & .BankDeposits.ToString(CultureInfo.InvariantCulture)
+                GetSQL_Insert_FMS_BankReconciliation += ", " & .BankWithdrawals.ToString(CultureInfo.InvariantCulture)
                 GetSQL_Insert_FMS_BankReconciliation += ", " & .GLAccountID
                 GetSQL_Insert_FMS_BankReconciliation += " ) "
             End With
@@ -194,7 +198,7 @@ Public Class clsFMS_BankReconciliation
 
     ''' <summary>
     ''' Builds the UPDATE text for the object's ID. The empty-StatementNo check runs after the
-    ''' DECLARE and SET have already been added.
+    ''' DECLARE and SET have already been added, and then returns an empty string.
     ''' </summary>
     Public Shared Function GetSQL_Update_FMS_BankReconciliation(ByVal typFMS_BankReconciliation As cls_FMS_BankReconciliation, ByVal typConnection As IConnectionVars) As String
         GetSQL_Update_FMS_BankReconciliation = ""
@@ -206,7 +210,7 @@ Public Class clsFMS_BankReconciliation
             With typFMS_BankReconciliation
                 If .StatementNo = "" Then
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, "[StatementNo] cannot be empty.", MsgBoxStyle.Critical)
-                    Return GetSQL_Update_FMS_BankReconciliation
+                    Return ""
                 End If
                 ' FolioNo, ReconciliationNo, CreatedDate and CreatedByUserID are not in the SET
                 ' list, so an update never changes them.
@@ -214,15 +218,15 @@ Public Class clsFMS_BankReconciliation
                 GetSQL_Update_FMS_BankReconciliation += " SET "
                 GetSQL_Update_FMS_BankReconciliation += "  [StatementNo] = " & typConnection.dbcConnector.Str2SQL(.StatementNo)
                 GetSQL_Update_FMS_BankReconciliation += ", [StatementDate] = " & typConnection.dbcConnector.Date2SQL(.StatementDate)
-                GetSQL_Update_FMS_BankReconciliation += ", [OpeningBalance] = " & .OpeningBalance
-                GetSQL_Update_FMS_BankReconciliation += ", [ClosingBalance] = " & .ClosingBalance
+                GetSQL_Update_FMS_BankReconciliation += ", [OpeningBalance] = " & .OpeningBalance.ToString(CultureInfo.InvariantCulture)
+                GetSQL_Update_FMS_BankReconciliation += ", [ClosingBalance] = " & .ClosingBalance.ToString(CultureInfo.InvariantCulture)
                 GetSQL_Update_FMS_BankReconciliation += ", [BankAccountID] = " & .BankAccountID
                 GetSQL_Update_FMS_BankReconciliation += ", [LastUpdated] = getdate() "
                 GetSQL_Update_FMS_BankReconciliation += ", [LastUpdatedByUserID] = " & typConnection.chlHandler.UserID
                 GetSQL_Update_FMS_BankReconciliation += ", [StatusID] = " & .StatusID
                 GetSQL_Update_FMS_BankReconciliation += ", [OpeningDate] = " & typConnection.dbcConnector.Date2SQL(.OpeningDate)
-                GetSQL_Update_FMS_BankReconciliation += ", [BankDeposits] = " & .BankDeposits
-                GetSQL_Update_FMS_BankReconciliation += ", [BankWithdrawals] = " & .BankWithdrawals
+                GetSQL_Update_FMS_BankReconciliation += ", [BankDeposits] = " & .BankDeposits.ToString(CultureInfo.InvariantCulture)
+                GetSQL_Update_FMS_BankReconciliation += ", [BankWithdrawals] = " & .BankWithdrawals.ToString(CultureInfo.InvariantCulture)
                 GetSQL_Update_FMS_BankReconciliation += ", [GLAccountID] = " & .GLAccountID
                 GetSQL_Update_FMS_BankReconciliation += " WHERE "
                 GetSQL_Update_FMS_BankReconciliation += " [ID] "
