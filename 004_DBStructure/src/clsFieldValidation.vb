@@ -71,7 +71,7 @@ Public Class clsFieldValidation
 			For Each ctlProposedControl In ctlControl.Controls
 				If bReturn Then
 					If ctlProposedControl.GetType.BaseType.Name.ToUpper = "FORM" Then
-						SetFormControls(ctlProposedControl, typConnection, bIsSave)
+						bReturn = SetFormControls(ctlProposedControl, typConnection, bIsSave)
 					Else
 						bReturn = SetFormControlObject(sFrmName, ctlProposedControl, typConnection, bIsSave)
 					End If
