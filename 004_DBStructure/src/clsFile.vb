@@ -48,8 +48,8 @@ Public Class clsFile
     End Function
 
     Public Shared Function SaveToLocalDisk(typFile As LANTAVIA.Entities.cls_FileStructure, sLocalPathAndName As String, typConnection As LANTAVIA.Interfaces.IConnectionVars) As Boolean
-        Dim typStream As System.IO.FileStream
-        Dim typBinaryWriter As System.IO.BinaryWriter
+        Dim typStream As System.IO.FileStream = Nothing
+        Dim typBinaryWriter As System.IO.BinaryWriter = Nothing
         SaveToLocalDisk = False
 
         Try
@@ -67,6 +67,9 @@ Public Class clsFile
             SaveToLocalDisk = True
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        Finally
+            If typBinaryWriter IsNot Nothing Then typBinaryWriter.Dispose()
+            If typStream IsNot Nothing Then typStream.Dispose()
         End Try
 
     End Function
