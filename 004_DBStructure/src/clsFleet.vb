@@ -316,7 +316,7 @@ Public Class clsFleet
                 sSQL = GetSQL_Update_Fleet(typFleet, typConnection)
             Else
                 ' The NonML statement leaves FleetNo, AccessoryEquipment and EngineModelSeries
-                ' untouched. It also leaves ExternalVehicleID and CustomerFleet unchanged.
+                ' untouched. It does write ExternalVehicleID and CustomerFleet.
                 sSQL = GetSQL_Update_Fleet_NonML(typFleet, typConnection)
             End If
 
@@ -810,6 +810,8 @@ Public Class clsFleet
                 sSQL = sSQL & ", [ServiceDueDate] = " & typConnection.dbcConnector.Date2SQL(.ServiceDueDate)
                 sSQL = sSQL & ", [HydrostaticTestingDueDate] = " & typConnection.dbcConnector.Date2SQL(.HydrostaticTestingDueDate)
                 sSQL = sSQL & ", [VentValveTestingDueDate] = " & typConnection.dbcConnector.Date2SQL(.VentValveTestingDueDate)
+                sSQL = sSQL & ", [ExternalVehicleID] = " & typConnection.dbcConnector.Str2SQL(.ExternalVehicleID)
+                sSQL = sSQL & ", [CustomerFleet] = " & .CustomerFleet
                 sSQL &= " WHERE "
                 sSQL &= " [ID] "
                 sSQL &= " = "
@@ -916,7 +918,7 @@ Public Class clsFleet
                 sSQL &= ", [HydrostaticTestingDueDate] "
                 sSQL &= ", [VentValveTestingDueDate] "
                 ' ExternalVehicleID is not in this list. In this class it is written only by
-                ' GetSQL_Update_Fleet.
+                ' the two update statements.
                 sSQL &= ", [CustomerFleet] "
                 sSQL &= " ) "
                 sSQL &= " VALUES "
