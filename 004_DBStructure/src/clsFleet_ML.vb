@@ -174,6 +174,7 @@ Public Class clsTMS_FleetTracking
                         End If
                         typTMS_FleetTracking.SenderReceiverID = .Item("SenderReceiverID")
                         typTMS_FleetTracking.ConsignmentID = .Item("ConsignmentID")
+                        typTMS_FleetTracking.TransportPackageID = .Item("TransportPackageID")
                     End With
             End Select
         Catch ex As Exception
@@ -229,6 +230,7 @@ Public Class clsTMS_FleetTracking
             sSQL &= ", [ArrivedDate] "
             sSQL &= ", [SenderReceiverID]"
             sSQL &= ", [ConsignmentID]"
+            sSQL &= ", [TransportPackageID]"
             sSQL &= " ) "
             sSQL &= " VALUES "
             sSQL &= " ( "
@@ -238,6 +240,7 @@ Public Class clsTMS_FleetTracking
             sSQL &= ", " & typConnection.dbcConnector.Date2SQL(typTMS_FleetTracking_Temp.ArrivedDate)
             sSQL &= ", " & typTMS_FleetTracking_Temp.SenderReceiverID
             sSQL &= ",  " & typTMS_FleetTracking_Temp.ConsignmentID
+            sSQL &= ", " & typTMS_FleetTracking_Temp.TransportPackageID
             sSQL &= " ) "
 
             typTMS_FleetTracking_Temp = Nothing
@@ -311,6 +314,7 @@ Public Class clsTMS_FleetTracking
             sSQL &= ", [ArrivedDate] "
             sSQL &= ", [SenderReceiverID]"
             sSQL &= ", [ConsignmentID]"
+            sSQL &= ", [TransportPackageID]"
             sSQL &= " FROM [TMS_FleetTracking] "
             sSQL &= sCondition
 
