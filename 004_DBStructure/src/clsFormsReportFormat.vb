@@ -256,9 +256,8 @@ Public Class clsFormsReportFormat
                 blnAns = _typConnection.dbcConnector.ExecTransaction(strSQL)
                 If blnAns = False Then
                     _typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, _typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
-                    ' From here on, the value returned is the rollback's result rather than
-                    ' the batch's.
-                    blnAns = _typConnection.dbcConnector.RollbackTransaction()
+                    ' The batch's failure is returned, whatever the rollback's result.
+                    _typConnection.dbcConnector.RollbackTransaction()
                 Else
                     blnAns = _typConnection.dbcConnector.CommitTransaction()
                 End If
