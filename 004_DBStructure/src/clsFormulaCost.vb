@@ -125,7 +125,7 @@ Public Class clsFormulaCost
                 GetSQL_Insert_VALLATRO_FormulaCost = GetSQL_Insert_VALLATRO_FormulaCost & " ( "
                 GetSQL_Insert_VALLATRO_FormulaCost = GetSQL_Insert_VALLATRO_FormulaCost & "  " & .FormulaID & "" '+ 1 - 1
                 GetSQL_Insert_VALLATRO_FormulaCost = GetSQL_Insert_VALLATRO_FormulaCost & ", " & .CostID & "" '+ 1 - 2
-                GetSQL_Insert_VALLATRO_FormulaCost = GetSQL_Insert_VALLATRO_FormulaCost & ", " & .CostValue & "" '+ 1 - 3
+                GetSQL_Insert_VALLATRO_FormulaCost = GetSQL_Insert_VALLATRO_FormulaCost & ", " & Convert.ToString(.CostValue, System.Globalization.CultureInfo.InvariantCulture) & "" '+ 1 - 3
                 GetSQL_Insert_VALLATRO_FormulaCost = GetSQL_Insert_VALLATRO_FormulaCost & ", " & .ParentProductID & "" '+ 1 - 3
                 GetSQL_Insert_VALLATRO_FormulaCost = GetSQL_Insert_VALLATRO_FormulaCost & " ) "
 
@@ -151,7 +151,7 @@ Public Class clsFormulaCost
                 GetSQL_Update_VALLATRO_FormulaCost = GetSQL_Update_VALLATRO_FormulaCost & " SET "
                 GetSQL_Update_VALLATRO_FormulaCost = GetSQL_Update_VALLATRO_FormulaCost & "  [FormulaID] = " & .FormulaID & "" '+2
                 GetSQL_Update_VALLATRO_FormulaCost = GetSQL_Update_VALLATRO_FormulaCost & ", [CostID] = " & .CostID & "" '+2
-                GetSQL_Update_VALLATRO_FormulaCost = GetSQL_Update_VALLATRO_FormulaCost & ", [CostValue] = " & .CostValue & "" '+2
+                GetSQL_Update_VALLATRO_FormulaCost = GetSQL_Update_VALLATRO_FormulaCost & ", [CostValue] = " & Convert.ToString(.CostValue, System.Globalization.CultureInfo.InvariantCulture) & "" '+2
                 GetSQL_Update_VALLATRO_FormulaCost = GetSQL_Update_VALLATRO_FormulaCost & ", [ParentProductID] = " & .ParentProductID & "" '+2
                 GetSQL_Update_VALLATRO_FormulaCost = GetSQL_Update_VALLATRO_FormulaCost & " WHERE "
                 GetSQL_Update_VALLATRO_FormulaCost = GetSQL_Update_VALLATRO_FormulaCost & " [ID] "
