@@ -173,10 +173,10 @@ ExitProcedure:
             strSQL = strSQL &   ", " & typTemp.SortingPosition
             strSQL = strSQL &   ", " & typTemp.MixHeading
             ' MixName is the only text value and goes through Str2SQL. The other values are
-            ' numbers or enums and are appended as they stand.
+            ' numbers or enums and are appended unquoted.
             strSQL = strSQL &   ", " & typConnection.dbcConnector.Str2SQL(typTemp.MixName)
             strSQL = strSQL &   ", " & typTemp.ProductID
-            strSQL = strSQL &   ", " & typTemp.Quantity
+            strSQL = strSQL &   ", " & typTemp.Quantity.ToString(System.Globalization.CultureInfo.InvariantCulture)
             strSQL = strSQL &   ", " & typTemp.UOMID
             strSQL = strSQL &   ", " & typTemp.Level
             strSQL = strSQL &   ", " & typTemp.OtherFormulaID
@@ -239,7 +239,7 @@ ExitProcedure:
             strSQL = strSQL &   ", [MixHeading] = " & typTemp.MixHeading
             strSQL = strSQL &   ", [MixName] = " & typConnection.dbcConnector.Str2SQL(typTemp.MixName)
             strSQL = strSQL &   ", [ProductID] = " & typTemp.ProductID
-            strSQL = strSQL &   ", [Quantity] = " & typTemp.Quantity
+            strSQL = strSQL &   ", [Quantity] = " & typTemp.Quantity.ToString(System.Globalization.CultureInfo.InvariantCulture)
             strSQL = strSQL &   ", [UOMID] = " & typTemp.UOMID
             strSQL = strSQL &   ", [Level] = " & typTemp.Level
             strSQL = strSQL &   ", [OtherFormulaID] = " & typTemp.OtherFormulaID
