@@ -446,6 +446,7 @@ Public Class clsFreightTypeProfile
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
 
         End Try
+        Return New cls_TMS_FreightTypeProfile
 
     End Function
 
