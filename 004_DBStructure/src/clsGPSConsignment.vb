@@ -58,6 +58,17 @@ Public Class clsGPSConsignment
                     typRecord.GPSOrderPosition = drwRow.Item("GPSOrderPosition")
                     typRecord.Processed = drwRow.Item("Processed")
                     typRecord.ICSGPSSystemID = drwRow.Item("ICSGPSSystemID")
+                    typRecord.GPSVehicle = drwRow.Item("GPSVehicle").ToString
+                    typRecord.GPSDriver = drwRow.Item("GPSDriver").ToString
+                    If Not IsDBNull(drwRow.Item("GPSStartTime")) Then
+                        typRecord.GPSStartTime = drwRow.Item("GPSStartTime")
+                    End If
+                    If Not IsDBNull(drwRow.Item("GPSPickUpTime")) Then
+                        typRecord.GPSPickupTime = drwRow.Item("GPSPickUpTime")
+                    End If
+                    If Not IsDBNull(drwRow.Item("GPSCompleteTime")) Then
+                        typRecord.GPSCompleteTime = drwRow.Item("GPSCompleteTime")
+                    End If
 
                 Case TrueFalseErrorType.ERROR
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name,
@@ -293,9 +304,8 @@ Public Class clsGPSConsignment
                         sSQL = " UPDATE [TMS_GPSConsignment] "
                         sSQL &= " SET "
                         ' Every column is overwritten, including GPSVehicle, GPSDriver and the
-                        ' three GPS times. Populate_TMS_GPSConsignment does not read those five,
-                        ' so a record loaded through it writes back whatever those properties
-                        ' hold.
+                        ' three GPS times. Populate_TMS_GPSConsignment reads those five, so a
+                        ' record loaded through it writes back the stored values.
                         sSQL &= "  [GPSConsignmentID] = " & typConnection.dbcConnector.Str2SQL(.GPSConsignmentID)
                         sSQL &= ", [GPSUnitID] = " & typConnection.dbcConnector.Str2SQL(.GPSUnitID)
                         sSQL &= ", [GPSJobFound] = " & .GPSJobFound
@@ -402,6 +412,11 @@ Public Class clsGPSConsignment
             sSQL &= ", [GPSOrderPosition] "
             sSQL &= ", [Processed] "
             sSQL &= ", [ICSGPSSystemID] "
+            sSQL &= ", [GPSVehicle] "
+            sSQL &= ", [GPSDriver] "
+            sSQL &= ", [GPSStartTime] "
+            sSQL &= ", [GPSPickUpTime] "
+            sSQL &= ", [GPSCompleteTime] "
             sSQL &= " FROM [TMS_GPSConsignment] "
             sSQL &= sCondition
 
