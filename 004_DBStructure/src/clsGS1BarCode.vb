@@ -62,8 +62,11 @@ Public Class clsGS1Barcode
                     Case enumDataType.Number
                         If hasDecimalSeparator = LANTAVIA.Enums.YesNoType.YesValue Then
                             Dim decNumericValue As Decimal = Val(Mid(sBarcode, sPrefix.Length + 1, length))
-                            sBarcode = Mid(sBarcode, sPrefix.Length + length + 1)
+                            sValue = decNumericValue.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                        Else
+                            sValue = Mid(sBarcode, sPrefix.Length + 1, length)
                         End If
+                        sBarcode = Mid(sBarcode, sPrefix.Length + length + 1)
                     Case enumDataType.String
                         If hasDecimalSeparator = LANTAVIA.Enums.YesNoType.YesValue Then
                             ' When the flag is Yes, the string has the fixed configured length.
@@ -75,7 +78,7 @@ Public Class clsGS1Barcode
                             sValue = ""
                             If sVar.Length > 0 Then
                                 sValue = sVar(0)
-                                sBarcode = sBarcode.Substring(sPrefix.Length + sVar(0).Length)
+                                sBarcode = sBarcode.Substring(Math.Min(sBarcode.Length, sPrefix.Length + sVar(0).Length + 1))
                             Else
                                 sBarcode = ""
                             End If
