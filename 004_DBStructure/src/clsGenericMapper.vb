@@ -33,9 +33,9 @@ Public Class clsGenericMapper
 
 				If Not typMapperAttribute.bIgnore Then
 					If Not IsNothing(sTargetValues) Then
-						bSuccess = MapMembers(sourceObject, TargetObject, sourceField, typMapperAttribute, bSkipUnsuppliedValues)
+						bSuccess = MapMembers(sourceObject, TargetObject, sourceField, typMapperAttribute, bSkipUnsuppliedValues) AndAlso bSuccess
 					Else
-						bSuccess = MapMember(sourceObject, TargetObject, sourceField, typMapperAttribute, bSkipUnsuppliedValues)
+						bSuccess = MapMember(sourceObject, TargetObject, sourceField, typMapperAttribute, bSkipUnsuppliedValues) AndAlso bSuccess
 					End If
 					' Nested Map calls replace the shared member lists, so they are reloaded for
 					' this object before the next member. For Each keeps enumerating the list it
@@ -54,9 +54,9 @@ Public Class clsGenericMapper
 
 	Private Sub GetMappingProperties(sourceObject As Object, TargetObject As Object)
 
-		' The cache is keyed on the source type alone, checked through the first cached member's
-		' declaring type. Target members are re-read only together with source members.
-		If _sourceProperties.Any = False OrElse sourceObject.GetType IsNot _sourceProperties.First.DeclaringType Then
+		' The cache is keyed on the source and target types, checked through the first cached
+		' member's declaring type. Both member lists are re-read together.
+		If _sourceProperties.Any = False OrElse sourceObject.GetType IsNot _sourceProperties.First.DeclaringType OrElse _targetProperties.Any = False OrElse TargetObject.GetType IsNot _targetProperties.First.DeclaringType Then
 			_sourceProperties = GetMembers(sourceObject)
 			_targetProperties = GetMembers(TargetObject)
 		End If
@@ -91,7 +91,7 @@ Public Class clsGenericMapper
 				For i As Integer = 0 To TargetValues.Count - 1
 
 					Dim objTargetClass As Object = Activator.CreateInstance(sTargetClass)
-					bSuccess = Map(TargetValues(i), objTargetClass, bSkipUnsuppliedValues)
+					bSuccess = Map(TargetValues(i), objTargetClass, bSkipUnsuppliedValues) AndAlso bSuccess
 					targetValue.Add(objTargetClass)
 				Next
 				SetValue(targetField, TargetObject, targetValue)
@@ -104,7 +104,7 @@ Public Class clsGenericMapper
 				For i As Integer = 0 To TargetValues.Count - 1
 
 					Dim objTargetClass As Object = Activator.CreateInstance(arrayType)
-					bSuccess = Map(TargetValues(i), objTargetClass, bSkipUnsuppliedValues)
+					bSuccess = Map(TargetValues(i), objTargetClass, bSkipUnsuppliedValues) AndAlso bSuccess
 					targetArray(i) = objTargetClass
 				Next
 				SetValue(targetField, TargetObject, targetArray)
@@ -134,11 +134,11 @@ Public Class clsGenericMapper
 			' when there is another class to map to enter here, else use the brackets to check for a specific class
 			If IsNothing(targetClass) = False Then
 				'do the same for all properties of it
-				Map(GetValue(sourceField, sourceObject), GetValue(targetClass, TargetObject), bSkipUnsuppliedValues)
+				bSuccess = Map(GetValue(sourceField, sourceObject), GetValue(targetClass, TargetObject), bSkipUnsuppliedValues)
 			Else
 				' Without a specific target class, the nested object's members are flattened onto
 				' the same target object.
-				Map(GetValue(sourceField, sourceObject), TargetObject, bSkipUnsuppliedValues)
+				bSuccess = Map(GetValue(sourceField, sourceObject), TargetObject, bSkipUnsuppliedValues)
 			End If
 
 		Else
