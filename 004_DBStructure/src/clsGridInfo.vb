@@ -959,6 +959,7 @@ Public Class clsGridInfo
 
 
         Catch ex As Exception
+            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, vbCritical)
         End Try
     End Function
 
@@ -1005,7 +1006,7 @@ Public Class clsGridInfo
                         End If
 
                         sSQL += "     DELETE FROM SQL_Statements WHERE [Name] = " & typConnection.dbcConnector.Str2SQL(sGridName) & vbCrLf
-                        sSQL += "     INSERT INTO SQL_Statements (Name, SQL_Statement, Order_By, ManualList, LastUpdated, UserID, IncludeSummary, IsModified, PreventInstantSearch, Notes, DontAutoResize, AllowSavingColumns) " & vbCrLf
+                        sSQL += "     INSERT INTO SQL_Statements (Name, SQL_Statement, Order_By, ManualList, LastUpdated, UserID, IncludeSummary, IsModified, PreventInstantSearch, Notes, Title, DontAutoResize, AllowSavingColumns) " & vbCrLf
                         sSQL += "     VALUES ( " & typConnection.dbcConnector.Str2SQL(sGridName)
                         sSQL += ", " & typConnection.dbcConnector.Str2SQL(dtrSQLRow("SQL_Statement").ToString)
                         sSQL += ", " & typConnection.dbcConnector.Str2SQL(dtrSQLRow("Order_By").ToString)
@@ -1030,6 +1031,7 @@ Public Class clsGridInfo
                         Else
                             sSQL += ", ''"
                         End If
+                        sSQL += ", " & typConnection.dbcConnector.Str2SQL(dtrSQLRow("Title").ToString)
                         sSQL &= ", " & dtrSQLRow("DontAutoResize")
                         sSQL &= ", " & dtrSQLRow("AllowSavingColumns")
                         sSQL += " ) " & vbCrLf
@@ -1052,6 +1054,7 @@ Public Class clsGridInfo
 
             stwWriter.WriteLine()
         Catch ex As Exception
+            bSuccess = False
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, vbCritical)
         End Try
         Return bSuccess
