@@ -83,7 +83,7 @@ Public Class clsGridInfo_ML
 
             sSql = " DELETE [GridInfo_ML] "
             sSql += " WHERE "
-            sSql += " [ID] = " & typGridInfo_ML.ID
+            sSql += " [GridInfoID] = " & typGridInfo_ML.ID
 
         Catch ex As Exception
             sSql = "EXEC LogCriticalError '" & System.Reflection.MethodBase.GetCurrentMethod().Name & "'"
