@@ -63,7 +63,7 @@ Partial Public Class clsImport
                     ' This is a numeric fallback for cells Excel holds as numbers. It lets a cell
                     ' of 1000 match an account stored as "01000".
                     If Decimal.TryParse(dr.Item("GL Account"), decDummy) Then
-                        _dtvGLAccount.RowFilter = " CONVERT(GL_AccountNo,'System.Decimal') = " & dr.Item("GL Account")
+                        _dtvGLAccount.RowFilter = " CONVERT(GL_AccountNo,'System.Decimal') = " & decDummy.ToString(System.Globalization.CultureInfo.InvariantCulture)
                     End If
                 End If
                 ' Zero or several accounts both fail; only a single match is taken.
@@ -319,7 +319,7 @@ Partial Public Class clsImport
                     If typQPV_Temp.IsQuantityBreak = True Then
                         'Do one time for the worksheet - first time
                         For Each typFieldMap As TemplateMap In (From x As TemplateMap In _TemplateMaps
-                                                                Where x.Pricing.PricingTableType = enumPricingTableType.QuantityBreaks).ToList
+                                                                Where x.Pricing IsNot Nothing AndAlso x.Pricing.PricingTableType = enumPricingTableType.QuantityBreaks).ToList
                             'skip these checks and the building up of the price parcel
                             bProceedWithTheseFieldsValidation = False
                         Next
@@ -438,9 +438,8 @@ Partial Public Class clsImport
                     Else
                         'If the runrate has not been set then check if main pricing code should be assigned to a ratecard category
                         Dim sRatecardNumber As String = GetValueFromColumnType(drRow, enumImportTemplateColumnType.Ratecard_Number)
-                        ' With no run rate, the value is copied from the first row whose value in
-                        ' this column equals the ratecard number. That can never be this row,
-                        ' since its own cell is blank.
+                        ' With no run rate, the value is copied from the first other row that has
+                        ' the same ratecard number and a run rate set.
                         If sRatecardNumber <> "" Then
                             'Only pull out the properties of the lines matching.
                             If (From x As IncomingField In _lstInFields
@@ -448,7 +447,8 @@ Partial Public Class clsImport
                                Where(Function(x) x.MapMatrix.ColumnType IsNot Nothing).
                                Where(Function(x) x.MapMatrix.ColumnType.Type = enumImportTemplateColumnType.Ratecard_Number).FirstOrDefault IsNot Nothing Then
                                 Dim drMatch As DataRow = (From dr As DataRow In _dtImportedData
-                                                          Where dr.Item(typFieldMap.InColumnName).ToString.Trim = sRatecardNumber).FirstOrDefault
+                                                          Where dr IsNot drRow AndAlso dr.Item(typFieldMap.InColumnName).ToString.Trim <> "" AndAlso
+                                                                GetValueFromColumnType(dr, enumImportTemplateColumnType.Ratecard_Number) = sRatecardNumber).FirstOrDefault
                                 If drMatch IsNot Nothing Then
                                     Dim sThisColumnName As String = typFieldMap.InColumnName
                                     'If there's a source populated manually, still pick that over the INColumn
