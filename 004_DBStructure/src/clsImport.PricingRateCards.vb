@@ -173,6 +173,8 @@ Partial Public Class clsImport
                 _typConnection.dbcConnector.ClearErrorException()
             End If
         Catch ex As Exception
+            If blnHasCommitTrans Then _typConnection.dbcConnector.RollbackTransaction()
+            blnHasCommitTrans = False
             _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex)
         End Try
         Return blnHasCommitTrans
