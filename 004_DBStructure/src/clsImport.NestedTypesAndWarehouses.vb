@@ -101,14 +101,18 @@ Partial Public Class clsImport
         Public Overloads Function Equals(x As clsPriceParcel, y As clsPriceParcel) As Boolean Implements IEqualityComparer(Of clsPriceParcel).Equals
             Dim bEquals As Boolean = x.typPricingHeader.Equals(y.typPricingHeader) And x.typEffDate.Equals(y.typEffDate)
             If bEquals = True Then
-                bEquals = x.typQBList.Equals(y.typQBList)
+                If x.typQBList Is Nothing OrElse y.typQBList Is Nothing Then
+                    bEquals = x.typQBList Is y.typQBList
+                Else
+                    bEquals = x.typQBList.SequenceEqual(y.typQBList)
+                End If
             End If
             Return bEquals
         End Function
 
         Public Overloads Function GetHashCode(obj As clsPriceParcel) As Integer Implements IEqualityComparer(Of clsPriceParcel).GetHashCode
             Dim value As Integer = obj.typPricingHeader.GetHashCode Or obj.typEffDate.GetHashCode
-            If obj.typQBList IsNot Nothing Then value = value Or obj.typQBList.GetHashCode
+            If obj.typQBList IsNot Nothing Then value = value Or obj.typQBList.Count.GetHashCode
             Return value
         End Function
     End Class
@@ -437,6 +441,7 @@ Partial Public Class clsImport
                                 Dim lValue = CLng(Val(row.Item("WarehouseID").ToString))
                                 lstWarehouseID.Add(lValue)
                             Next
+                            bResult = True
                     End Select
                 Case Else
                     bResult = True
