@@ -212,7 +212,9 @@ Partial Public Class clsImport
 
                 Case enumImportGenDestinationType.FuelTransaction
                     bReturnVal = WriteFuelTransactionsToCreditorInvoice()
-                    bReturnVal = WriteFuelTransactionsFromImport(Nothing)
+                    If bReturnVal Then
+                        bReturnVal = WriteFuelTransactionsFromImport(Nothing)
+                    End If
 
                 Case enumImportGenDestinationType.PricingRateCards
                     bReturnVal = WritePricingRateCardsToClass(bSuppressConfirmationMessage)
@@ -487,6 +489,7 @@ Partial Public Class clsImport
             ' _dtImportedData for good and RejectChanges cannot bring them back. It also commits
             ' any other pending edits in the table.
             _dtImportedData.AcceptChanges()
+            bReturnVal = True
 
         Catch ex As Exception
             _typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
