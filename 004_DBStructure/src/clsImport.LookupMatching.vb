@@ -162,11 +162,11 @@ Partial Public Class clsImport
             ' first field. With a filter, the second match field is tried only if the first one
             ' left no rows.
             If sAdditionalFilter = "" OrElse dataView.Count = 0 Then
-                sFilter = sMatchSecondField & " = " & _typConnection.dbcConnector.Str2RowFilter(sValue) & sAdditionalFilter
+                sFilter = If(sMatchSecondField = "", sMatchField, sMatchSecondField) & " = " & _typConnection.dbcConnector.Str2RowFilter(sValue) & sAdditionalFilter
                 dataView.RowFilter = sFilter
             End If
 
-            If sAdditionalFilter = "" OrElse dataView.Count = 0 Then
+            If dataView.Count = 0 Then
                 'Group Match
                 Select Case typTemplateMap.TransformScript.ToUpper
                     Case "CONTAINS"
@@ -174,8 +174,7 @@ Partial Public Class clsImport
                         ' replacements are not escaped again. For example, "A*B" becomes "A[*]B"
                         ' and the filter is LIKE '%A[*]B%'. The escaped sValue is also what gets
                         ' passed to ReportErrorForColumn.
-                        If sValue.Contains("[") Then sValue = sValue.Replace("[", "[[]")
-                        If sValue.Contains("]") Then sValue = sValue.Replace("]", "[]]")
+                        sValue = Regex.Replace(sValue, "[\[\]]", "[$0]")
                         If sValue.Contains("*") Then sValue = sValue.Replace("*", "[*]")
                         If sValue.Contains("%") Then sValue = sValue.Replace("%", "[%]")
                         sFilter = sMatchField & " LIKE " & _typConnection.dbcConnector.Str2RowFilter("%" & sValue & "%") & sAdditionalFilter
