@@ -314,6 +314,7 @@ Partial Public Class clsImport
     ''' </remarks>
     Public Function CopyToNewTemplate(sNewTemplateCode As String) As Boolean
         Dim bRetVal As Boolean = False
+        Dim bInTransaction As Boolean = False
         Try
             ' An unset TemplateID means there is nothing to copy. The function returns False
             ' before any database work.
@@ -344,6 +345,7 @@ Partial Public Class clsImport
             If bRetVal = False Then
                 Exit Try
             End If
+            bInTransaction = True
             ' Val turns an empty or non-numeric lookup into 0. The old name row's Numfield1 is
             ' carried over to the new name row.
             Dim lOldTemplateNameID As Long = Val(clsParamVar.GetValue(_typConnection, "IMPORT_TEMPLATE_NAMES", ReturnTypes.ID, Me.TemplateID, ReturnTypes.NumField1, False, False).ToString)
@@ -368,6 +370,7 @@ Partial Public Class clsImport
             sSQL = sSQL & "," & lOldTemplateNameID.ToString & vbNewLine
             sSQL = sSQL & ") "
 
+            bRetVal = False
             If _typConnection.dbcConnector.ExecSQL(sSQL) = True Then
                 lNewTemplateNameID = _typConnection.dbcConnector.Identity
                 ' Only a positive identity counts as success. That ID becomes Numfield1 of every
@@ -399,9 +402,11 @@ Partial Public Class clsImport
                     sCode = orow("Code") & iCnt.ToString
                 End While
                 orow("Code") = sCode
-                ' A row that fails to build contributes an empty string. It is left out of the
-                ' batch rather than stopping the copy.
-                sSQL = sSQL & GetSQL_Insert_Param(orow.Row, _typConnection.chlHandler) & vbNewLine
+                ' A row that fails to build contributes an empty string, and the copy is then
+                ' rolled back.
+                Dim sRowSQL As String = GetSQL_Insert_Param(orow.Row, _typConnection.chlHandler)
+                If sRowSQL = "" Then bRetVal = False
+                sSQL = sSQL & sRowSQL & vbNewLine
             Next
 
             'copy all of the values into actual params and if any fail, just set the pertinent flag to False so we can roll back
@@ -428,7 +433,9 @@ Partial Public Class clsImport
                         sCode = orow("Code") & iCnt.ToString
                     End While
                     orow("Code") = sCode
-                    sSQL = sSQL & GetSQL_Insert_Param(orow.Row, _typConnection.chlHandler) & vbNewLine
+                    Dim sRowSQL As String = GetSQL_Insert_Param(orow.Row, _typConnection.chlHandler)
+                    If sRowSQL = "" Then bRetVal = False
+                    sSQL = sSQL & sRowSQL & vbNewLine
                 Next
 
                 'copy all of the values into actual params and if any fail, just set the pertinent flag to False so we can roll back
@@ -454,18 +461,21 @@ Partial Public Class clsImport
                         sCode = orow("Code") & iCnt.ToString
                     End While
                     orow("Code") = sCode
-                    sSQL = sSQL & GetSQL_Insert_Param(orow.Row, _typConnection.chlHandler) & vbNewLine
+                    Dim sRowSQL As String = GetSQL_Insert_Param(orow.Row, _typConnection.chlHandler)
+                    If sRowSQL = "" Then bRetVal = False
+                    sSQL = sSQL & sRowSQL & vbNewLine
                 Next
 
                 'copy all of the values into actual params and if any fail, just set the pertinent flag to False so we can roll back
                 If bRetVal = True And sSQL <> "" Then bRetVal = _typConnection.dbcConnector.ExecSQL(sSQL)
             End If
 
+            bInTransaction = False
             If bRetVal = False Then
                 _typConnection.chlHandler.Err_Handler(Reflection.MethodInfo.GetCurrentMethod.Name, _typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 _typConnection.dbcConnector.ClearErrorException()
-                ' After a rollback, bRetVal holds the rollback's result, not the copy's.
-                bRetVal = _typConnection.dbcConnector.RollbackTransaction
+                ' After a rollback, bRetVal stays False.
+                _typConnection.dbcConnector.RollbackTransaction()
             Else
                 ' The return value is the commit's result, so a failed commit still reports False.
                 bRetVal = _typConnection.dbcConnector.CommitTransaction
@@ -473,6 +483,10 @@ Partial Public Class clsImport
             Exit Try
         Catch ex As Exception
             _typConnection.chlHandler.Err_Handler(Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            If bInTransaction = True Then
+                _typConnection.dbcConnector.RollbackTransaction()
+                bRetVal = False
+            End If
             Exit Try
         Finally
             ' Runs on every exit path, including the early ones before the transaction began.
@@ -489,8 +503,8 @@ Partial Public Class clsImport
     Private Function GetSQL_Insert_Param(rowParam As DataRow, chlHandler As CentralHandlerLibrary.Handler) As String
         Try
             Dim sSQL As String = ""
-            ' Without a group name the row cannot be stored. The empty return lets the caller
-            ' leave it out of the batch.
+            ' Without a group name the row cannot be stored. The empty return makes the caller
+            ' roll the copy back.
             If rowParam.Item("Param").ToString = "" Then
                 chlHandler.Err_Handler(Reflection.MethodInfo.GetCurrentMethod.Name, "[Param] cannot be empty.", MsgBoxStyle.Critical)
                 Return ""
