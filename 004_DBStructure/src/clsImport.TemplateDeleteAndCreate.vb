@@ -114,6 +114,7 @@ Partial Public Class clsImport
                 _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, _typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 _typConnection.dbcConnector.ClearErrorException()
                 blnSaved = _typConnection.dbcConnector.RollbackTransaction
+                blnSaved = False
 
             Else
                 ' The return value is the result of the commit.
