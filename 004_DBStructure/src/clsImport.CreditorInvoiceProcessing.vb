@@ -225,9 +225,9 @@ Partial Public Class clsImport
                 '' Check consistency with static col values.
                 If (_lValidRows + _lProblemRows) = 0 Then
                     lastInvoice = CStr(row("CR Code"))
-                    lastInvoiceDate = CDate(row("_InvoiceDate_"))
-                    lastGross = CDec(row("_Gross_"))
-                    lastNett = CDec(row("_Nett_"))
+                    lastInvoiceDate = If(IsDBNull(row("_InvoiceDate_")), Nothing, CDate(row("_InvoiceDate_")))
+                    lastGross = If(IsDBNull(row("_Gross_")), 0D, CDec(row("_Gross_")))
+                    lastNett = If(IsDBNull(row("_Nett_")), 0D, CDec(row("_Nett_")))
                 Else
                     ' Only rows with no errors so far are checked against the header baseline, so
                     ' a row carries at most one "Header fields do not match" error on top of its
