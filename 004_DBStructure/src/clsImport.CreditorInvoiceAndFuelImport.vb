@@ -94,11 +94,12 @@ Partial Public Class clsImport
                         iLineItem.Description = dr("Description")
                     End If
 
-                    ' TaxInclAmount is only assigned in the tax-inclusive branch above, so these
-                    ' totals rely on that branch for their GST split.
-                    LineTotalDist += iLineItem.TaxInclAmount
+                    ' Without the tax-inclusive branch above, TaxInclAmount stays 0 and the line
+                    ' amount counts as its gross, so these totals carry no GST for such lines.
+                    Dim decLineGross As Decimal = If(iLineItem.TaxInclAmount = 0, iLineItem.Amount, iLineItem.TaxInclAmount)
+                    LineTotalDist += decLineGross
                     LineTotalNet += iLineItem.Amount
-                    LineTotalGST += (iLineItem.TaxInclAmount - iLineItem.Amount)
+                    LineTotalGST += (decLineGross - iLineItem.Amount)
 
                     iLineItem = Nothing
                     iLine += 1
@@ -338,7 +339,7 @@ Partial Public Class clsImport
                 Else
                     dr("_TranFee_") = 0
                 End If
-                If iMatchedColumnCount >= iMinColumnCount And bFleetOK Then
+                If iMatchedColumnCount >= iMinColumnCount And bFleetOK And dr(_sErrDescColumnName) = "" Then
                     _lValidRows += 1
                 Else
                     _lProblemRows += 1
