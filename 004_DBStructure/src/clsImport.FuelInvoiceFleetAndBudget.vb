@@ -90,8 +90,8 @@ Partial Public Class clsImport
 					decGrossByTaxRateXGSTRate = .NettAmount
 				Else
 					' The rate is used here as a whole-number percentage. At rate 10, a tax of 9
-					' gives 9 * 10 + 9 = 99 as the gross that tax covers.
-					decGrossByTaxRateXGSTRate = .TaxAmount * decDefaultTaxRate + .TaxAmount
+					' gives 9 * (100 / 10) + 9 = 99 as the gross that tax covers.
+					decGrossByTaxRateXGSTRate = .TaxAmount * (100 / decDefaultTaxRate) + .TaxAmount
 				End If
 
 				decTaxCalcMarginError = decGrossByTaxRateXGSTRate - .TaxAmount
@@ -443,6 +443,7 @@ Premature_Exit:
 							End If
 						End If
 					Next
+					If bSuccess = False Then Exit For
 				End If
 
 				' Progress advances for every row, including rows with errors, unlike the fuel
@@ -561,6 +562,7 @@ Premature_Exit:
 							End If
 						End If
 					Next
+					If bSuccess = False Then Exit For
 				End If
 
 				ProgressIncrement()
