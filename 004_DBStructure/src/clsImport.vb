@@ -584,13 +584,14 @@ Partial Public Class clsImport
     ''' <returns></returns>
     Public Function LoadXLSFile(ByVal sImportingFileName As String) As Boolean
         Dim bRetValue As Boolean = False
+        Dim objExcelApp As Object = Nothing
+        Dim filename As Object = Nothing
         Try
 
             Dim ExcelContents As New SortedDictionary(Of Long, String())
             _sFileNameOnly = System.IO.Path.GetFileName(sImportingFileName)
 
             Dim missing As Object = System.Reflection.Missing.Value
-            Dim filename As Object
 
             Dim RowCount As Integer = 1
             Dim ColumnCount As Integer = 1
@@ -599,7 +600,7 @@ Partial Public Class clsImport
             Dim worksheet As Object
 
             ' setup the excel parsing object
-            Dim objExcelApp As Object = CreateObject("Excel.Application")
+            objExcelApp = CreateObject("Excel.Application")
             objExcelApp.Visible = False ' run invisible 
 
             ' ===========================
@@ -683,7 +684,9 @@ Partial Public Class clsImport
 
             ' clean up the excel file
             filename.Close()
+            filename = Nothing
             objExcelApp.Quit()
+            objExcelApp = Nothing
             ' Collects released COM wrappers so they do not keep the Excel process alive after
             ' Quit.
             System.GC.Collect()
@@ -696,6 +699,9 @@ Partial Public Class clsImport
 
         Catch Ex As Exception
             _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, Ex, MsgBoxStyle.Critical)
+        Finally
+            If filename IsNot Nothing Then filename.Close(False)
+            If objExcelApp IsNot Nothing Then objExcelApp.Quit()
         End Try
 
         Return bRetValue
@@ -758,6 +764,7 @@ Partial Public Class clsImport
 
             End Using
 
+            If sbFileErrors.Length > 0 Then _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, New Exception(sbFileErrors.ToString), MsgBoxStyle.Exclamation)
             bRetValue = TransferToDatatable(SortedContents, HeaderFirstRow)
             If bRetValue = True Then bRetValue = InitializeDatatable()
 
@@ -847,12 +854,22 @@ Partial Public Class clsImport
                 ' reset the progress bar
                 ProgressReset(dicImportedData.Count)
 
-                For lImportRow As Long = importRowCounter To dicImportedData.Count
+                For Each lImportRow As Long In dicImportedData.Keys.Skip(importRowCounter - 1)
                     Dim rowList As List(Of String) = New List(Of String)
                     rowList.AddRange(dicImportedData.Item(lImportRow).ToList)
 
                     ' add the row to the data table
-                    _dtImportedData.Rows.Add(rowList.ToArray.Take(_dtImportedData.Columns.Count).ToArray)
+                    Dim rowValues As Object() = rowList.Cast(Of Object).Take(_dtImportedData.Columns.Count).ToArray
+                    For iCol As Integer = 0 To rowValues.Length - 1
+                        Dim dteCell As Date
+                        If _dtImportedData.Columns(iCol).DataType IsNot GetType(String) AndAlso CStr(rowValues(iCol)) = String.Empty Then
+                            rowValues(iCol) = DBNull.Value
+                        ElseIf _dtImportedData.Columns(iCol).DataType Is GetType(DateTime) AndAlso ParseDate(CStr(rowValues(iCol)), dteCell, "d/M/yyyy") Then
+                            ' Day first, as the Excel reader writes dates and the import reads them.
+                            rowValues(iCol) = dteCell
+                        End If
+                    Next
+                    _dtImportedData.Rows.Add(rowValues)
                     ProgressIncrement()  ' UPDATE THE PROGRESS BAR 
                 Next
             End If
