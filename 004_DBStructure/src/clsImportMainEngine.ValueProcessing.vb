@@ -71,10 +71,10 @@ Partial Public Class clsImport
                         Case enumDataType.eText
                             'Do nothing for text at the moment
                         Case enumDataType.eNumeric
-                            ' The parsed decimal is not written back because the working field
-                            ' name is empty. The error flag is dropped when the empty-value error
+                            ' The parsed decimal is written back to the column type's working
+                            ' field. The error flag is dropped when the empty-value error
                             ' was already added, so a blank required cell is reported once.
-                            If TryParseDecimal(drRow, typFieldMap.InColumnName.ToString, "", typFieldMap.AlwaysRequired And Not bErrorIfNotParsed) Then
+                            If TryParseDecimal(drRow, typFieldMap.InColumnName.ToString, typFieldMap.ColumnType.WorkingFieldName, typFieldMap.AlwaysRequired And Not bErrorIfNotParsed) Then
                                 typValidationVars.iNumIDFound += 1
                             End If
                         Case enumDataType.eDate
@@ -227,7 +227,7 @@ Partial Public Class clsImport
                                     ' column type number. Val yields 0 when the result is not
                                     ' numeric.
                                     Dim lColID As Long = Val(clsParamVar.GetValue(_typConnection, "IMPORT_MAP_SAPPHIRE_FILTER", ReturnTypes.Code, sFieldValue, ReturnTypes.NumField1, False, False).ToString)
-                                    Dim typFieldSpecialFilterValueTemplateMap = (From x In _TemplateMaps Where x.ColumnType.Type = CType(lColID, enumImportTemplateColumnType)).FirstOrDefault
+                                    Dim typFieldSpecialFilterValueTemplateMap = (From x In _TemplateMaps Where x.ColumnType IsNot Nothing AndAlso x.ColumnType.Type = CType(lColID, enumImportTemplateColumnType)).FirstOrDefault
 
                                     If typFieldSpecialFilterValueTemplateMap Is Nothing Then
                                         AppendErrorDescColumn(drRow, "Special Filter Value column not complete.")
@@ -551,7 +551,8 @@ Partial Public Class clsImport
         Try
             Dim decValue As Decimal
 
-            If Decimal.TryParse(drRow(sImportedFieldName).ToString, decValue) Then
+            Dim bParsed As Boolean = Decimal.TryParse(drRow(sImportedFieldName).ToString, decValue)
+            If bParsed Then
 
                 If sWorkingFieldName <> "" Then
 
@@ -565,9 +566,9 @@ Partial Public Class clsImport
                 End If
 
             End If
-            ' True only means no exception was raised. A value that fails Decimal.TryParse still
-            ' returns True, and False comes only from the Catch.
-            Return True
+            ' True means the value was parsed. A value that fails Decimal.TryParse returns
+            ' False, as does an exception caught below.
+            Return bParsed
         Catch ex As Exception
             _typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
             Return False
