@@ -127,7 +127,7 @@ Partial Public Class clsImport
 
                 ProcessPhantomEntries(drRow)
 
-                ProcessDelayedColumns(drRow)
+                ProcessDelayedColumns(drRow, bThisPricingMatched)
 
                 If bHasExtraCharges = False Then
                     ' The check only counts as matched when a pricing code was matched and pricing
@@ -294,7 +294,7 @@ Partial Public Class clsImport
     ''' Re-runs matching for the pricing-code columns that ProcessDelayValidation held back. A fresh
     ''' ValidationVars is created for each map, so no state carries over between them.
     ''' </summary>
-    Private Function ProcessDelayedColumns(drRow As DataRow) As Boolean
+    Private Function ProcessDelayedColumns(drRow As DataRow, ByRef bThisPricingMatched As Boolean) As Boolean
 
         Dim bReturn As Boolean = False
 
@@ -321,7 +321,7 @@ Partial Public Class clsImport
                                     ProcessNotMatchedMessages(drRow, typMap, typValidationVars)
                                     ProcessDirectParsing(drRow, typMap, typValidationVars)
                                 Else
-                                    WasMainPricingCodeMatched(typMap, False)
+                                    WasMainPricingCodeMatched(typMap, bThisPricingMatched)
                                 End If
 
                         End Select
