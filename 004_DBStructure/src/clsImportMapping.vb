@@ -422,8 +422,8 @@ Public Class clsImportMapping
                     End If
 
                     'Else return the data of the record
-                    sCode = dtsTempDataSet.Tables(0).Rows(0).Item("MappingData")
-                    sDescription = dtsTempDataSet.Tables(0).Rows(0).Item("Description")
+                    sCode = dtsTempDataSet.Tables(0).Rows(0).Item("MappingData").ToString
+                    sDescription = dtsTempDataSet.Tables(0).Rows(0).Item("Description").ToString
                     lID = dtsTempDataSet.Tables(0).Rows(0).Item("ID")
                     Return True
             End Select
