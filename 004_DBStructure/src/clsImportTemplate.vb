@@ -92,7 +92,7 @@ Public Class clsImportTemplate
 
             ' Mappings are replaced only when the object carries some; an empty list leaves the
             ' stored mappings as they are.
-            If typImportTemplate.Mapping.Any Then
+            If blnRet = True AndAlso typImportTemplate.Mapping.Any Then
                 'Remove existing Mapping
                 clsImportTemplateMapping.DeleteImportTemplateMapping(typImportTemplate.ID, typConnection)
 
@@ -145,14 +145,16 @@ Public Class clsImportTemplate
             ' must exist before its mappings are inserted.
             If blnRet = True Then
                 blnRet = typConnection.dbcConnector.CommitTransaction
-                'Populate the newly created ID.
-                typImportTemplate.ID = typConnection.dbcConnector.ScopeIdentity
+                If blnRet = True Then
+                    'Populate the newly created ID.
+                    typImportTemplate.ID = typConnection.dbcConnector.ScopeIdentity
 
-                If typImportTemplate.Mapping.Any Then
-                    For Each typImportTemplateMapping As cls_ImportTemplateMapping In typImportTemplate.Mapping
-                        typImportTemplateMapping.ImportTemplateID = typImportTemplate.ID
-                        clsImportTemplateMapping.InsertImportTemplateMapping(typImportTemplateMapping, typConnection)
-                    Next
+                    If typImportTemplate.Mapping.Any Then
+                        For Each typImportTemplateMapping As cls_ImportTemplateMapping In typImportTemplate.Mapping
+                            typImportTemplateMapping.ImportTemplateID = typImportTemplate.ID
+                            clsImportTemplateMapping.InsertImportTemplateMapping(typImportTemplateMapping, typConnection)
+                        Next
+                    End If
                 End If
             End If
 
