@@ -365,7 +365,9 @@ Public Class clsImportTemplateMapping
 
         Try
             strSQL = GetSQL_Delete_AllImportTemplateMapping(lImportTemplateID, typConnection)
-            typConnection.dbcConnector.ExecSQL(strSQL)
+            If Not typConnection.dbcConnector.ExecSQL(strSQL) Then
+                typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
+            End If
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try
