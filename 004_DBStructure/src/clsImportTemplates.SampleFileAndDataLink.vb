@@ -158,6 +158,14 @@ exit_here:
             Return bRtn
 
         Catch ex As Exception
+            Try
+                If oWkbk IsNot Nothing Then oWkbk.Close(False)
+            Catch
+            End Try
+            Try
+                If oApp IsNot Nothing Then oApp.Quit()
+            Catch
+            End Try
             _typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try
     End Function
@@ -362,7 +370,7 @@ exit_here:
                 If FindColumnImMapMatrix(x.ColumnName, typTarget, False, True, bFound) Then
                     'Found the name of the field in the matrix, bFound may or not, be populated
 
-                    If Not bFound AndAlso x.ColumnName.ToUpper.EndsWith("CODE") Then
+                    If Not bFound AndAlso x.ColumnName.Length >= 5 AndAlso x.ColumnName.ToUpper.EndsWith("CODE") Then
                         ' Retries with the last five characters dropped, so a separator before
                         ' CODE goes too: "CUST_CODE" (9 characters) is looked up as "CUST".
                         FindColumnImMapMatrix(x.ColumnName.Substring(0, x.ColumnName.Length - 5),
