@@ -29,6 +29,7 @@ Partial Public Class clsImport
                                               pp.typPricingHeader.PricingTableID_10,
                                               pp.typPricingHeader.PricingTableID_11,
                                               pp.typPricingHeader.PricingTableID_12,
+                                              pp.typEffDate.EffectiveDate,
                                               If(pp.typQBList Is Nothing OrElse pp.typQBList.Count = 0, 0D, pp.typQBList.First.QtyFrom)).ToList
 
             Dim typLastPP As clsPriceParcel = Nothing
@@ -188,7 +189,7 @@ Partial Public Class clsImport
                         Dim lID As Long = Val(drRow(strField).ToString)
 
                         'number fields will always change but strings always = what was already there (when the input table had >1 qty break row per code)
-                        If Not (_TemplateMaps.Where(Function(x) x.ColumnType.WorkingFieldName = mapIns.ColumnType.WorkingFieldName).ToList.Count > 1 AndAlso lID = 0) Then
+                        If Not (_TemplateMaps.Where(Function(x) x.ColumnType IsNot Nothing AndAlso x.ColumnType.WorkingFieldName = mapIns.ColumnType.WorkingFieldName).ToList.Count > 1 AndAlso lID = 0) Then
 
                             'populate Pricing Header Table
                             If InsertPricingHeaderValues(typPP.typPricingHeader, typPCVar, mapIns.Pricing.PricingTableType, lID) Then
