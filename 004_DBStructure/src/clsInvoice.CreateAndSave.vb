@@ -132,11 +132,11 @@ Partial Public Class clsInvoice
 
                                 _lFuelLevyTypeID = CLng((Val((oDefaultValues.GetValue("FUEL_LEVY_CHARGE", EnumReturnValue.eValue)))))
 
-                                ' A zero fuel levy service code ends the method at once with a
-                                ' message.
+                                ' A zero fuel levy service code stops the run with a message.
                                 If _lFuelLevyTypeID = 0 Then
                                     typConnection.chlHandler.MLMsg_Handler("clsInvoice_1", MsgBoxStyle.Exclamation)
-                                    Return False
+                                    bRetVal = False
+                                    Exit Do
                                 End If
 
                                 _sFuelLevyDesc = typConnection.prmParameters.GetParamID("SERVICE_CODE", SearchParam_Types.ID, _lFuelLevyTypeID, SearchParam_SortByTypes.Description)
@@ -157,6 +157,7 @@ Partial Public Class clsInvoice
                         ' Invoices whose NumField4 is 4 get neither an admin fee nor a fuel levy.
                         If invoice.NumField4 <> 4 Then
                             bRetVal = SaveWMSAdminFeeToInvoice(invoice, CType(invoice.NumField2, Long), bAdminFeeApplied, typConnection)
+                            If bRetVal = False Then Exit Do
                         End If
 
                         ' On a WMS invoice an admin fee and a fuel levy may not both apply;
@@ -216,6 +217,7 @@ Partial Public Class clsInvoice
                                     If sSQL <> "" Then
                                         bMinimumChargeApplied = True
                                         bRetVal = typConnection.dbcConnector.ExecTransaction(sSQL)
+                                        If bRetVal = False Then Exit Do
                                     End If
                                 End If
                             End With
@@ -389,6 +391,7 @@ Partial Public Class clsInvoice
 
 
                 ' Only the ID of each collected header is used later, for the auto update.
+                invoice = clsInvoiceHeader.GetFMS_InvoiceHeader(lFMS_InvoiceID, typConnection)
                 lInvoices.Add(invoice)
 
                 prgProgress.Increment(1)
@@ -457,6 +460,7 @@ Partial Public Class clsInvoice
 
         Catch ex As Exception
             ' An exception rolls back only a transaction this method began.
+            bRetVal = False
             If bInTransaction = False Then typConnection.dbcConnector.RollbackTransaction()
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
