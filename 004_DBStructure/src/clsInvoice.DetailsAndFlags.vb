@@ -535,6 +535,7 @@ Partial Public Class clsInvoice
 
             If typResults = LANTAVIA.Enums.TrueFalseErrorType.Error Then
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                Return False
             ElseIf typResults = LANTAVIA.Enums.TrueFalseErrorType.False Then
                 Dim sError As String = typResultsDS.Tables(0).Rows(0)("InvoiceNo").ToString
                 typConnection.chlHandler.MLMsg_Handler("CancelInvoice_1", MsgBoxStyle.Exclamation, sError)
@@ -587,7 +588,7 @@ Partial Public Class clsInvoice
             ' This adds to the running total rather than replacing it, so each call must pass only
             ' the new amount. For example, two calls with 12.50 move TaxReported from 0 to 25.00.
             ' A NULL TaxReported stays NULL in SQL addition.
-            strSQL += " SET [TaxReported] = [TaxReported] + " & decTaxAmount
+            strSQL += " SET [TaxReported] = [TaxReported] + " & decTaxAmount.ToString(System.Globalization.CultureInfo.InvariantCulture)
             strSQL += " WHERE [ID] = " & lInvoiceID
 
         Catch ex As Exception 'catch errors
