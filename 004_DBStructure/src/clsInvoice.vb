@@ -117,7 +117,8 @@ Partial Public Class clsInvoice
                                 ' message.
                                 If _lFuelLevyTypeID = 0 Then
                                     typConnection.chlHandler.MLMsg_Handler("clsInvoice_1", MsgBoxStyle.Exclamation)
-                                    Return False
+                                    bResult = False
+                                    Exit For
                                 End If
                                 _sFuelLevyDesc = typConnection.prmParameters.GetParamID("SERVICE_CODE", SearchParam_Types.eSearchBy_ID, _lFuelLevyTypeID, SearchParam_SortByTypes.eSearchByCode)
                                 _lFuelLevyUOMID = Val(defValues.GetValue("FUEL_LEVY_UOM", enumReturnValue.eRet_ID))
@@ -143,6 +144,7 @@ Partial Public Class clsInvoice
                         ' only add when not a tax invoice (type 4)
                         If invoice.NumField4 <> 4 Then
                             bResult = SaveWMSAdminFeeToInvoice(invoice, invoice.NumField2, bIsDebtorGuarantor, typConnection)
+                            If Not bResult Then Exit For
                         End If
 
                         ' A guarantor invoice that would carry a fuel levy aborts the whole run.
@@ -203,6 +205,7 @@ Partial Public Class clsInvoice
                                         bHasMinimumCharge = True
                                         ' run the update query
                                         bResult = typConnection.dbcConnector.ExecTransaction(strSQL)
+                                        If Not bResult Then Exit For
                                     End If
                                 End If
                             End If
@@ -362,6 +365,7 @@ Partial Public Class clsInvoice
 
                 ' These collected headers supply the invoice IDs for the auto update once every
                 ' item has succeeded.
+                If invoice Is Nothing OrElse invoice.ID <> lNewInvID Then invoice = clsInvoiceHeader.GetFMS_InvoiceHeader(lNewInvID, typConnection)
                 dtInvoiceHeaders.Add(invoice)
 
                 ' update progress
@@ -416,6 +420,7 @@ Partial Public Class clsInvoice
 
         Catch ex As Exception
             ' Rolls back only when this call opened the transaction.
+            bResult = False
             If bInTransaction = False Then typConnection.dbcConnector.RollbackTransaction()
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
 
