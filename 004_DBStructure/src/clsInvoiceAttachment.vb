@@ -28,7 +28,7 @@ Public Class clsInvoiceAttachment
             sSQLStatement = clsGridInfo.GetSQLStatement(" WHERE [Name] = " & typConnection.dbcConnector.Str2SQL(sSQLName), typConnection).SQL_Statement
 
             ' The language defaults to 1 when no language object is set.
-            sSQLStatement = sSQLStatement.Replace("%LangID%", IIf(typConnection.chlHandler.Language Is Nothing, 1, typConnection.chlHandler.Language.CurrentLanguageID))
+            sSQLStatement = sSQLStatement.Replace("%LangID%", If(typConnection.chlHandler.Language Is Nothing, 1, typConnection.chlHandler.Language.CurrentLanguageID))
             sSQLStatement = sSQLStatement.Replace("%InvoiceID%", lInvoiceID)
 
             With typConnection.dbcConnector
@@ -111,7 +111,7 @@ Public Class clsInvoiceAttachment
                         For Each dtcColumn As DataColumn In dtbTable.Columns
                             ' Each name gets a leading comma that Substring(1) strips afterwards.
                             ' For example, columns ID and SKU give "ID","SKU".
-                            sbBuffer.Append(",""" & dtcColumn.ColumnName & """")
+                            sbBuffer.Append(",""" & dtcColumn.ColumnName.Replace("""", """""") & """")
                         Next
                         objWriter.WriteLine(sbBuffer.ToString.Substring(1))
 
@@ -119,7 +119,7 @@ Public Class clsInvoiceAttachment
                             sbBuffer = New StringBuilder()
                             For iColumn As Integer = 0 To dtbTable.Columns.Count - 1
                                 ' A DBNull value is written as an empty quoted field, "".
-                                sbBuffer.Append(",""" & dtrRow(iColumn).ToString & """")
+                                sbBuffer.Append(",""" & dtrRow(iColumn).ToString.Replace("""", """""") & """")
                             Next
                             objWriter.WriteLine(sbBuffer.ToString.Substring(1))
                         Next
