@@ -30,7 +30,7 @@ Public Class clsInvoiceDistribution
                         Populate_FMS_InvoiceDistribution.Description = .Item("Description").ToString
                         Populate_FMS_InvoiceDistribution.Amount = .Item("Amount")
                         Populate_FMS_InvoiceDistribution.ForeignAmount = .Item("ForeignAmount")
-                        Populate_FMS_InvoiceDistribution.CurrencyID = .Item("CurrencyID")
+                        If dtsDataset.Tables(0).Columns.Contains("CurrencyID") AndAlso Not IsDBNull(.Item("CurrencyID")) Then Populate_FMS_InvoiceDistribution.CurrencyID = .Item("CurrencyID")
                         ' _CurrencyID is assigned only when the column exists and holds a value.
                         If dtsDataset.Tables(0).Columns.Contains("CurrencyID") AndAlso Not IsDBNull(.Item("CurrencyID")) Then Populate_FMS_InvoiceDistribution._CurrencyID = .Item("CurrencyID")
                     End With
@@ -114,8 +114,8 @@ Public Class clsInvoiceDistribution
                 GetSQL_Insert_FMS_InvoiceDistribution &= ", " & .GL_LocationID
                 GetSQL_Insert_FMS_InvoiceDistribution &= ", " & .GL_AccountID
                 GetSQL_Insert_FMS_InvoiceDistribution &= ", " & typConnection.dbcConnector.Str2SQL(.Description)
-                GetSQL_Insert_FMS_InvoiceDistribution &= ", " & .Amount
-                GetSQL_Insert_FMS_InvoiceDistribution &= ", " & .ForeignAmount
+                GetSQL_Insert_FMS_InvoiceDistribution &= ", " & .Amount.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                GetSQL_Insert_FMS_InvoiceDistribution &= ", " & .ForeignAmount.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 GetSQL_Insert_FMS_InvoiceDistribution &= ", " & .CurrencyID
                 GetSQL_Insert_FMS_InvoiceDistribution &= " ) "
             End With
