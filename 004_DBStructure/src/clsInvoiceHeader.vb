@@ -1,4 +1,5 @@
 Imports System.Reflection
+Imports System.Globalization
 Imports CentralHandlerLibrary
 Imports LANTAVIA.Enums
 Imports AdvancedTextBox
@@ -43,6 +44,7 @@ Public Class clsInvoiceHeader
                 ' them makes the conversion throw; the handler reports it, and the header comes
                 ' back filled only up to that column.
                 typFMS_InvoiceHeader.ID = CLng(.Item("ID"))
+                typFMS_InvoiceHeader.InvoiceRunID = CLng(.Item("InvoiceRunID"))
                 ' Text columns use ToString, so a NULL becomes an empty string rather than an
                 ' error.
                 typFMS_InvoiceHeader.InvoiceNo = .Item("InvoiceNo").ToString
@@ -312,17 +314,17 @@ Public Class clsInvoiceHeader
                     sSQL &= ", " & clsInvoiceStatus.InvoiceStatusID(eInvoiceStatus.Open, typConnection)
                 End If
                 sSQL &= ", " & .GLPeriodID
-                ' Decimal and Double values are joined using the current culture's formatting.
-                ' This relies on a culture that writes 12.5 with a dot; "12,5" would be read as
-                ' two values and break the column count.
-                sSQL &= ", " & .TaxReported
-                sSQL &= ", " & .InvoiceMinimum
+                ' Decimal and Double values are joined using the invariant culture's formatting,
+                ' so 12.5 is always written with a dot; "12,5" would be read as two values and
+                ' break the column count.
+                sSQL &= ", " & .TaxReported.ToString(CultureInfo.InvariantCulture)
+                sSQL &= ", " & .InvoiceMinimum.ToString(CultureInfo.InvariantCulture)
                 sSQL &= ", " & .CancelledUserID
                 sSQL &= ", " & typConnection.dbcConnector.Date2SQL(.CancelledDate)
                 sSQL &= ", " & .CancelReasonID
                 sSQL &= ", " & .ReplacementDetailID
                 sSQL &= ", " & .CurrencyID
-                sSQL &= ", " & .ExchangeRate
+                sSQL &= ", " & .ExchangeRate.ToString(CultureInfo.InvariantCulture)
                 sSQL &= ", " & typConnection.dbcConnector.Date2SQL(.ScheduledStartDate)
                 sSQL &= ", " & .IntervalID
                 sSQL &= ", " & .TemplateID
@@ -343,10 +345,10 @@ Public Class clsInvoiceHeader
                 sSQL &= ", " & .ReceiverID
                 sSQL &= ", " & .ReceiverAddrID
                 sSQL &= ", " & typConnection.dbcConnector.Str2SQL(.ReceiverCode)
-                sSQL &= ", " & .TotalAmount
-                sSQL &= ", " & .TotalTax
-                sSQL &= ", " & .SubTotal
-                sSQL &= ", " & .TotalExtras
+                sSQL &= ", " & .TotalAmount.ToString(CultureInfo.InvariantCulture)
+                sSQL &= ", " & .TotalTax.ToString(CultureInfo.InvariantCulture)
+                sSQL &= ", " & .SubTotal.ToString(CultureInfo.InvariantCulture)
+                sSQL &= ", " & .TotalExtras.ToString(CultureInfo.InvariantCulture)
                 sSQL &= ", " & CInt(.ConsolidateInv)
                 sSQL &= ", " & .PrintingLayoutID
                 sSQL &= ", " & typConnection.dbcConnector.Str2SQL(.Notes)
@@ -366,16 +368,16 @@ Public Class clsInvoiceHeader
                 sSQL &= ", " & typConnection.dbcConnector.Str2SQL(.TextField13)
                 sSQL &= ", " & typConnection.dbcConnector.Str2SQL(.TextField14)
                 sSQL &= ", " & typConnection.dbcConnector.Str2SQL(.TextField15)
-                sSQL &= ", " & .NumField1
-                sSQL &= ", " & .NumField2
-                sSQL &= ", " & .NumField3
-                sSQL &= ", " & .NumField4
-                sSQL &= ", " & .NumField5
-                sSQL &= ", " & .NumField6
-                sSQL &= ", " & .NumField7
-                sSQL &= ", " & .NumField8
-                sSQL &= ", " & .NumField9
-                sSQL &= ", " & .NumField10
+                sSQL &= ", " & .NumField1.ToString(CultureInfo.InvariantCulture)
+                sSQL &= ", " & .NumField2.ToString(CultureInfo.InvariantCulture)
+                sSQL &= ", " & .NumField3.ToString(CultureInfo.InvariantCulture)
+                sSQL &= ", " & .NumField4.ToString(CultureInfo.InvariantCulture)
+                sSQL &= ", " & .NumField5.ToString(CultureInfo.InvariantCulture)
+                sSQL &= ", " & .NumField6.ToString(CultureInfo.InvariantCulture)
+                sSQL &= ", " & .NumField7.ToString(CultureInfo.InvariantCulture)
+                sSQL &= ", " & .NumField8.ToString(CultureInfo.InvariantCulture)
+                sSQL &= ", " & .NumField9.ToString(CultureInfo.InvariantCulture)
+                sSQL &= ", " & .NumField10.ToString(CultureInfo.InvariantCulture)
                 sSQL &= ", " & CInt(.FlagField1)
                 sSQL &= ", " & CInt(.FlagField2)
                 sSQL &= ", " & CInt(.FlagField3)
@@ -523,10 +525,10 @@ Public Class clsInvoiceHeader
                 sSQL &= ", [ReceiverID] = " & .ReceiverID
                 sSQL &= ", [ReceiverAddrID] = " & .ReceiverAddrID
                 sSQL &= ", [ReceiverCode] = " & typConnection.dbcConnector.Str2SQL(.ReceiverCode)
-                sSQL &= ", [TotalAmount] = " & .TotalAmount
-                sSQL &= ", [TotalTax] = " & .TotalTax
-                sSQL &= ", [SubTotal] = " & .SubTotal
-                sSQL &= ", [TotalExtras] = " & .TotalExtras
+                sSQL &= ", [TotalAmount] = " & .TotalAmount.ToString(CultureInfo.InvariantCulture)
+                sSQL &= ", [TotalTax] = " & .TotalTax.ToString(CultureInfo.InvariantCulture)
+                sSQL &= ", [SubTotal] = " & .SubTotal.ToString(CultureInfo.InvariantCulture)
+                sSQL &= ", [TotalExtras] = " & .TotalExtras.ToString(CultureInfo.InvariantCulture)
                 sSQL &= ", [ConsolidateInv] = " & CInt(.ConsolidateInv)
                 sSQL &= ", [PrintingLayoutID] = " & .PrintingLayoutID
                 sSQL &= ", [Notes] = " & typConnection.dbcConnector.Str2SQL(.Notes)
@@ -552,16 +554,16 @@ Public Class clsInvoiceHeader
                 sSQL &= ", [TextField13] = " & typConnection.dbcConnector.Str2SQL(.TextField13)
                 sSQL &= ", [TextField14] = " & typConnection.dbcConnector.Str2SQL(.TextField14)
                 sSQL &= ", [TextField15] = " & typConnection.dbcConnector.Str2SQL(.TextField15)
-                sSQL &= ", [NumField1] = " & .NumField1
-                sSQL &= ", [NumField2] = " & .NumField2
-                sSQL &= ", [NumField3] = " & .NumField3
-                sSQL &= ", [NumField4] = " & .NumField4
-                sSQL &= ", [NumField5] = " & .NumField5
-                sSQL &= ", [NumField6] = " & .NumField6
-                sSQL &= ", [NumField7] = " & .NumField7
-                sSQL &= ", [NumField8] = " & .NumField8
-                sSQL &= ", [NumField9] = " & .NumField9
-                sSQL &= ", [NumField10] = " & .NumField10
+                sSQL &= ", [NumField1] = " & .NumField1.ToString(CultureInfo.InvariantCulture)
+                sSQL &= ", [NumField2] = " & .NumField2.ToString(CultureInfo.InvariantCulture)
+                sSQL &= ", [NumField3] = " & .NumField3.ToString(CultureInfo.InvariantCulture)
+                sSQL &= ", [NumField4] = " & .NumField4.ToString(CultureInfo.InvariantCulture)
+                sSQL &= ", [NumField5] = " & .NumField5.ToString(CultureInfo.InvariantCulture)
+                sSQL &= ", [NumField6] = " & .NumField6.ToString(CultureInfo.InvariantCulture)
+                sSQL &= ", [NumField7] = " & .NumField7.ToString(CultureInfo.InvariantCulture)
+                sSQL &= ", [NumField8] = " & .NumField8.ToString(CultureInfo.InvariantCulture)
+                sSQL &= ", [NumField9] = " & .NumField9.ToString(CultureInfo.InvariantCulture)
+                sSQL &= ", [NumField10] = " & .NumField10.ToString(CultureInfo.InvariantCulture)
                 sSQL &= ", [FlagField1] = " & CInt(.FlagField1)
                 sSQL &= ", [FlagField2] = " & CInt(.FlagField2)
                 sSQL &= ", [FlagField3] = " & CInt(.FlagField3)
@@ -570,14 +572,14 @@ Public Class clsInvoiceHeader
                 sSQL &= ", [DateField3] = " & typConnection.dbcConnector.Date2SQL(.DateField3)
                 sSQL &= ", [InvoicePrintedFlag] = " & CInt(.InvoicePrintedFlag)
                 sSQL &= ", [GLPeriodID] = " & .GLPeriodID
-                sSQL &= ", [TaxReported] = " & .TaxReported
-                sSQL &= ", [InvoiceMinimum] = " & .InvoiceMinimum
+                sSQL &= ", [TaxReported] = " & .TaxReported.ToString(CultureInfo.InvariantCulture)
+                sSQL &= ", [InvoiceMinimum] = " & .InvoiceMinimum.ToString(CultureInfo.InvariantCulture)
                 sSQL &= ", [CancelledUserID] = " & .CancelledUserID
                 sSQL &= ", [CancelledDate] = " & typConnection.dbcConnector.Date2SQL(.CancelledDate)
                 sSQL &= ", [CancelReasonID] = " & .CancelReasonID
                 sSQL &= ", [ReplacementDetailID] = " & .ReplacementDetailID
                 sSQL &= ", [CurrencyID] = " & .CurrencyID
-                sSQL &= ", [ExchangeRate] = " & .ExchangeRate
+                sSQL &= ", [ExchangeRate] = " & .ExchangeRate.ToString(CultureInfo.InvariantCulture)
                 sSQL &= ", [ScheduledStartDate] = " & typConnection.dbcConnector.Date2SQL(.ScheduledStartDate)
                 sSQL &= ", [IntervalID] = " & .IntervalID
                 sSQL &= ", [TemplateID] = " & .TemplateID
