@@ -1,4 +1,5 @@
 Imports System.Reflection
+Imports System.Globalization
 Imports LANTAVIA.Entities
 Imports LANTAVIA.Enums
 Imports CentralHandlerLibrary
@@ -106,13 +107,13 @@ Public Class clsInvoiceSubLines
                 sSQL += ", " & typConnection.dbcConnector.Str2SQL(.TextField3)
                 sSQL += ", " & typConnection.dbcConnector.Str2SQL(.TextField4)
                 sSQL += ", " & typConnection.dbcConnector.Str2SQL(.TextField5)
-                sSQL += ", " & .NumField1
-                sSQL += ", " & .NumField2
-                sSQL += ", " & .NumField3
-                sSQL += ", " & .NumField4
-                sSQL += ", " & .NumField5
-                sSQL += ", " & .NumField6
-                sSQL += ", " & .NumField7
+                sSQL += ", " & .NumField1.ToString(CultureInfo.InvariantCulture)
+                sSQL += ", " & .NumField2.ToString(CultureInfo.InvariantCulture)
+                sSQL += ", " & .NumField3.ToString(CultureInfo.InvariantCulture)
+                sSQL += ", " & .NumField4.ToString(CultureInfo.InvariantCulture)
+                sSQL += ", " & .NumField5.ToString(CultureInfo.InvariantCulture)
+                sSQL += ", " & .NumField6.ToString(CultureInfo.InvariantCulture)
+                sSQL += ", " & .NumField7.ToString(CultureInfo.InvariantCulture)
                 sSQL += ", " & .DocumentLineID
                 sSQL += " ) "
             End With
@@ -138,13 +139,13 @@ Public Class clsInvoiceSubLines
                 sSQL += ", [TextField3] = " & typConnection.dbcConnector.Str2SQL(.TextField3)
                 sSQL += ", [TextField4] = " & typConnection.dbcConnector.Str2SQL(.TextField4)
                 sSQL += ", [TextField5] = " & typConnection.dbcConnector.Str2SQL(.TextField5)
-                sSQL += ", [NumField1] = " & .NumField1
-                sSQL += ", [NumField2] = " & .NumField2
-                sSQL += ", [NumField3] = " & .NumField3
-                sSQL += ", [NumField4] = " & .NumField4
-                sSQL += ", [NumField5] = " & .NumField5
-                sSQL += ", [NumField6] = " & .NumField6
-                sSQL += ", [NumField7] = " & .NumField7
+                sSQL += ", [NumField1] = " & .NumField1.ToString(CultureInfo.InvariantCulture)
+                sSQL += ", [NumField2] = " & .NumField2.ToString(CultureInfo.InvariantCulture)
+                sSQL += ", [NumField3] = " & .NumField3.ToString(CultureInfo.InvariantCulture)
+                sSQL += ", [NumField4] = " & .NumField4.ToString(CultureInfo.InvariantCulture)
+                sSQL += ", [NumField5] = " & .NumField5.ToString(CultureInfo.InvariantCulture)
+                sSQL += ", [NumField6] = " & .NumField6.ToString(CultureInfo.InvariantCulture)
+                sSQL += ", [NumField7] = " & .NumField7.ToString(CultureInfo.InvariantCulture)
                 sSQL += ", [DocumentLineID] = " & .DocumentLineID
                 sSQL += " WHERE "
                 sSQL += " [ID] "
