@@ -63,8 +63,8 @@ Public Class clsIssuesEmail
                                 NoteTask.TxnNo = drv.Item("TxnNo")
                                 NoteTask.NoteID = drv.Item("SupportNotesID")
                                 NoteTask.NoteDesc = drv.Item("NoteDescription")
-                                NoteTask.OwnerOfIssueOrTask = drv.Item("AllocatedToIssueName")
-                                NoteTask.IncidentNumber = drv.Item("IncidentNumber")
+                                NoteTask.OwnerOfIssueOrTask = drv.Item("AllocatedToIssueName").ToString
+                                NoteTask.IncidentNumber = drv.Item("IncidentNumber").ToString
                                 aNoteTasksList.Add(NoteTask)
                                 aNoteIDList.Add(NoteTask.NoteID)
                             End If
@@ -91,9 +91,9 @@ Public Class clsIssuesEmail
                                     NoteTask.NoteID = drv.Item("SupportNotesID")
                                     NoteTask.TaskID = lngTaskID
                                     NoteTask.TaskDetail = drv.Item("SupportTaskDetail")
-                                    NoteTask.OwnerOfIssueOrTask = drv.Item("AssignedToTaskName")
-                                    NoteTask.TaskCode = drv.Item("TaskCode")
-                                    NoteTask.IncidentNumber = drv.Item("IncidentNumber")
+                                    NoteTask.OwnerOfIssueOrTask = drv.Item("AssignedToTaskName").ToString
+                                    NoteTask.TaskCode = drv.Item("TaskCode").ToString
+                                    NoteTask.IncidentNumber = drv.Item("IncidentNumber").ToString
                                     aNoteTasksThatOnlyHaveATaskList.Add(NoteTask)
                                     aTaskIDList.Add(NoteTask.TaskID)
                                 End If
@@ -441,11 +441,11 @@ Public Class clsIssuesEmail
                 Dim sAssignedToEmail As String = kvp.Key
                 ' A blank recipient asks, once per entry, whether to use the default receiver.
                 If sAssignedToEmail = "" Then sAssignedToEmail = ShouldSendToDefaultEmailAddress(CurrentUser, typConnection)
-                clsMail.SendMail(sEmailSubject, kvp.Value, sEmailSender, sAssignedToEmail, "", "", True, Nothing)
+                If sAssignedToEmail <> "" Then clsMail.SendMail(sEmailSubject, kvp.Value, sEmailSender, sAssignedToEmail, "", "", True, Nothing)
             Next
             clsMail = Nothing
 
-            ' True means every entry was attempted; the SendMail results are not checked.
+            ' True means every entry with an address was attempted; the SendMail results are not checked.
             Return True
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
