@@ -145,7 +145,7 @@ Public Class clsJobStatusChangeImportException
 				GetSQL_Update_ManifestLineImportExceptions += " WHERE "
 				GetSQL_Update_ManifestLineImportExceptions += " [ID] "
 				GetSQL_Update_ManifestLineImportExceptions += " = "
-				GetSQL_Update_ManifestLineImportExceptions += .ID
+				GetSQL_Update_ManifestLineImportExceptions &= .ID
 
 			End With
 
@@ -187,7 +187,7 @@ Public Class clsJobStatusChangeImportException
 			GetSQL_ManifestLineImportExceptions += ", [LogWhen] "
 			GetSQL_ManifestLineImportExceptions += ", [ManifestLineImportExceptionTypeID] "
 			GetSQL_ManifestLineImportExceptions += ", [IsExceptionCleared] "
-			GetSQL_ManifestLineImportExceptions += " FROM [CustomerOrderImportExceptions] "
+			GetSQL_ManifestLineImportExceptions += " FROM [ManifestLineImportExceptions] "
 			GetSQL_ManifestLineImportExceptions += sCondition
 
 		Catch exError As Exception
@@ -211,7 +211,7 @@ Public Class clsJobStatusChangeImportException
 			GetSQL_Update_ManifestLineImportExceptions_ClearAllByManifestLineID += " WHERE "
 			GetSQL_Update_ManifestLineImportExceptions_ClearAllByManifestLineID += " [ManifestLineID] "
 			GetSQL_Update_ManifestLineImportExceptions_ClearAllByManifestLineID += " = "
-			GetSQL_Update_ManifestLineImportExceptions_ClearAllByManifestLineID += lManifestLineID
+			GetSQL_Update_ManifestLineImportExceptions_ClearAllByManifestLineID &= lManifestLineID
 
 		Catch exError As Exception
 			GetSQL_Update_ManifestLineImportExceptions_ClearAllByManifestLineID = "EXEC LogCriticalError '" & System.Reflection.MethodBase.GetCurrentMethod().Name & "'"
@@ -349,8 +349,8 @@ Public Class clsJobStatusChangeImportException
 			Dim sSQL As String = ""
 			Dim dtsDataset As DataSet
 
-			' Rows are matched on CustomerOrderID using the manifest line's ID.
-			sSQL = GetSQL_ManifestLineImportExceptions(typConnection, " WHERE CustomerOrderID = " & typManifestLine.ID)
+			' Rows are matched on ManifestLineID using the manifest line's ID.
+			sSQL = GetSQL_ManifestLineImportExceptions(typConnection, " WHERE ManifestLineID = " & typManifestLine.ID)
 			dtsDataset = typConnection.dbcConnector.GetDataSet(sSQL)
 
 			Dim typTrueFalseErrorType As LANTAVIA.Enums.TrueFalseErrorType
