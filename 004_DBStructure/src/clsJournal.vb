@@ -197,7 +197,9 @@ Public Class clsJournal
 
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, ex, vbCritical)
-            typConnection.dbcConnector.RollbackTransaction()
+            If Not bWithinTxn Then
+                typConnection.dbcConnector.RollbackTransaction()
+            End If
             Return False
         End Try
 
@@ -447,7 +449,9 @@ Public Class clsJournal
             lCancelJournalStatusID = typConnection.prmParameters.GetParamID("JOURNAL_REVIEW_PROCESS_STATUS", SearchParam_Types.Parameter_Code, eJournalReviewProcessStatus.NEW_UNIDENTIFIED_DOCUMENT, SearchParam_SortByTypes.NumField1)
             bReturn = clsJournalFunction.SetJournalStatus(typJournal.ID, lCancelJournalStatusID, typConnection, 0, True)
 
-            bReturn = clsPayroll_BAS.CancelManualBAS(typJournal, typConnection, True)
+            If bReturn Then
+                bReturn = clsPayroll_BAS.CancelManualBAS(typJournal, typConnection, True)
+            End If
 
             If bReturn Then
                 bReturn = typConnection.dbcConnector.CommitTransaction()
@@ -692,7 +696,7 @@ Public Class clsJournal
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, ex, vbCritical)
         End Try
-        Return True
+        Return False
 
     End Function
 
