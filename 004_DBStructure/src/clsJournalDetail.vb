@@ -164,13 +164,15 @@ Public Class clsJournalDetail
 			' update visits them, not any ORDER BY.
 			sSQL &= " " & vbTab & "SET @LineNo = [JournalLineNo] = @LineNo + 1 " & vbNewLine
 			sSQL &= " WHERE [JournalHeaderID] = " & CStr(lJournalHeaderID) & vbNewLine & vbNewLine
-			' Matches on header, location and account only. Exchange rate and currency are not
-			' part of the join.
+			' Matches on header, location, account, exchange rate and currency, the same values
+			' the journal lines were grouped by.
 			sSQL &= "UPDATE FMS_DistributionDetail SET JournalLineID = FMS_JournalDetail.ID " & vbNewLine
 			sSQL &= "FROM FMS_DistributionDetail " & vbNewLine
 			sSQL &= "INNER JOIN FMS_JournalDetail ON FMS_JournalDetail.GL_LocationID = FMS_DistributionDetail.GL_LocationID " & vbNewLine
 			sSQL &= "AND FMS_JournalDetail.GL_AccountID = FMS_DistributionDetail.GL_AccountID " & vbNewLine
-			sSQL &= "AND FMS_JournalDetail.JournalHeaderID = FMS_DistributionDetail.JournalHeaderID" & vbNewLine
+			sSQL &= "AND FMS_JournalDetail.JournalHeaderID = FMS_DistributionDetail.JournalHeaderID " & vbNewLine
+			sSQL &= "AND FMS_JournalDetail.ExchangeRate = CAST(FMS_DistributionDetail.ExchangeRate AS decimal(18,6)) " & vbNewLine
+			sSQL &= "AND FMS_JournalDetail.CurrencyID = FMS_DistributionDetail.CurrencyID" & vbNewLine
 			sSQL &= "WHERE FMS_DistributionDetail.JournalHeaderID = " & CStr(lJournalHeaderID) & vbNewLine
 		Catch ex As Exception
 			' On failure the caller gets a call to the logging procedure instead of partial SQL,
@@ -209,13 +211,13 @@ Public Class clsJournalDetail
 				sSQL &= ", " & CStr(.JournalLineNo)
 				sSQL &= ", " & CStr(.GL_LocationID)
 				sSQL &= ", " & CStr(.GL_AccountID)
-				sSQL &= ", " & CStr(.Amount)
+				sSQL &= ", " & .Amount.ToString(System.Globalization.CultureInfo.InvariantCulture)
 				sSQL &= ", " & typConnection.dbcConnector.Str2SQL(.Description)
 				sSQL &= ", " & CStr(.IsReconciled)
 				sSQL &= ", " & CStr(.ParentJournalID)
-				sSQL &= ", " & CStr(.EnteredAmount)
+				sSQL &= ", " & .EnteredAmount.ToString(System.Globalization.CultureInfo.InvariantCulture)
 				sSQL &= ", " & CStr(.BASCategoryID)
-				sSQL &= ", " & CStr(.ExchangeRate)
+				sSQL &= ", " & .ExchangeRate.ToString(System.Globalization.CultureInfo.InvariantCulture)
 				sSQL &= ", " & CStr(.CurrencyID)
 				sSQL &= " ) "
 			End With
@@ -400,7 +402,7 @@ Public Class clsJournalDetail
 			Dim sCurrencyCode As String = clsParamVar.GetValue(typConnection, "CURRENCY_TYPE", ReturnTypes.ID, lCompanyCurrencyID, ReturnTypes.Code, False, False)
 
 			sSQL = " SELECT " & vbNewLine
-			sSQL &= " JD.* " & vbNewLine
+			sSQL &= " JD.[ID], JD.[JournalHeaderID], JD.[JournalLineNo], JD.[GL_LocationID], JD.[GL_AccountID], JD.[OrigAmount], JD.[Description], JD.[IsReconciled], JD.[ParentJournalID], JD.[EnteredAmount], JD.[BASCategoryID] " & vbNewLine
 			' The effective amount is EnteredAmount unless that is 0, in which case it is the
 			' stored Amount, renamed OrigAmount in the inner query.
 			sSQL &= " ,CASE WHEN EnteredAmount = 0 THEN " & vbNewLine
