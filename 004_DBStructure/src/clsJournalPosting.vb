@@ -77,6 +77,14 @@ Public Class clsJournalPosting
                     If sSQL = "" Then
                         Continue For
                     End If
+                    If sSQL.StartsWith("EXEC LogCriticalError ") Then
+                        If bWithinTransaction Then
+                            typConnection.dbcConnector.ExecTransaction(sSQL)
+                        Else
+                            clsCommonFunctions.CompleteTransaction(typConnection, sSQL)
+                        End If
+                        Continue For
+                    End If
 
                     ' Only journals of the JOURNAL_TYPE looked up here get BAS entries. Their SQL
                     ' and BAS save share one transaction unless the caller already owns one.
@@ -102,6 +110,9 @@ Public Class clsJournalPosting
                                     typConnection.dbcConnector.ClearErrorException()
                                 End If
                             End If
+                        End If
+                        If Not bTransactionStarted Then
+                            Continue For
                         End If
                     End If
 
@@ -195,6 +206,8 @@ Public Class clsJournalPosting
             sSQL += "   , H.TaxOverrideFlag AS [TaxOverrideFlag] "
             sSQL += "   , H.JournalDescription AS [JournalDescription] "
             sSQL += "   , H.JournalDate AS [JournalDate] "
+            sSQL += "   , H.CreatedByID AS [CreatedByID] "
+            sSQL += "   , H.JournalReference AS [JournalReference] "
             sSQL += "   , FMS_GL_Account.GL_AccountNo "
             sSQL += "   , FMS_GL_Location.Code AS LocationCode"
             sSQL += "   , ROUND(D.Amount, 2) AS RoundedAmount "
@@ -237,6 +250,8 @@ Public Class clsJournalPosting
                         typJournal.TaxOverrideFlag = rowInfo("TaxOverrideFlag")
                         typJournal.JournalDescription = rowInfo("JournalDescription")
                         typJournal.JournalDate = rowInfo("JournalDate")
+                        typJournal.CreatedByID = rowInfo("CreatedByID")
+                        typJournal.JournalReference = rowInfo("JournalReference").ToString
                         rowInfo = Nothing
 
                         ' The array is sized to the row count and filled by index i. A validation
