@@ -502,7 +502,7 @@ Partial Public Class clsLANTAVIAForms
             _lNextReportItemID = CLng(typParam.NumField4)
             _bNextReportMustHaveData = typParam.FlagField5 = 1
 
-            If _lNextReportItemID = _typReportFormat.ID And _lNextReportItemID > 0 Then
+            If _lNextReportItemID = typParam.ID And _lNextReportItemID > 0 Then
                 _lNextReportItemID = 0
                 Throw New Exception("The next report item cannot be the same as this report item")
             End If
@@ -607,7 +607,7 @@ Partial Public Class clsLANTAVIAForms
                 End If
             End If
 
-            If ((ReportDestination = enumLANTAVIAFormsOutputDestination.AppendedReport) Or ReportDestination) = 0 Then
+            If (ReportDestination And enumLANTAVIAFormsOutputDestination.AppendedReport) = 0 Then
                 eDestination = CType(ReportDestination And 15, enumLANTAVIAFormsOutputDestination)
                 If eDestination = enumLANTAVIAFormsOutputDestination.SaveToPDF OrElse eDestination = enumLANTAVIAFormsOutputDestination.SaveToImageFormat Then
                     If bResult AndAlso ReportFilename.Trim.Length = 0 AndAlso ReportStream Is Nothing Then
@@ -978,6 +978,7 @@ Partial Public Class clsLANTAVIAForms
                     AddHandler typPrintTool.PrintingSystem.StartPrint, AddressOf PrintingSystem_StartPrint
                     typPrintTool.PrintingSystem.ShowPrintStatusDialog = False
                     typPrintTool.Print()
+                    typPrintTool.Dispose()
                     _typForm._XtraReport.Dispose()
 
                 Case enumLANTAVIAFormsOutputDestination.SaveToPDF
@@ -1606,8 +1607,8 @@ Partial Public Class clsLANTAVIAForms
                         lstResult.Add(entCriteria.Value.ToString)
                     ElseIf TypeOf entCriteria.Value Is Dictionary(Of Long, String) Then
                         Dim dicValues As Dictionary(Of Long, String) = CType(entCriteria.Value, Dictionary(Of Long, String))
-                        ' For a Dictionary, the string values are returned, not the Long keys.
-                        lstResult.AddRange(dicValues.Select(Function(x) x.Value).ToList)
+                        ' For a Dictionary, the Long keys are returned, not the string values.
+                        lstResult.AddRange(dicValues.Select(Function(x) x.Key.ToString).ToList)
                     ElseIf TypeOf entCriteria.Value Is List(Of Long) Then
                         lstResult.AddRange(CType(entCriteria.Value, List(Of Long)).Select(Function(x) x.ToString).ToList)
                     ElseIf TypeOf entCriteria.Value Is List(Of String) Then
@@ -1778,6 +1779,7 @@ Partial Public Class clsLANTAVIAForms
         Try
             Using msDocument As New MemoryStream
                 psIncoming.SaveDocument(msDocument)
+                msDocument.Position = 0
                 psResult = New PrintingSystemBase
                 psResult.LoadDocument(msDocument)
             End Using
@@ -1927,8 +1929,13 @@ Partial Public Class clsLANTAVIAForms
                 ' which keeps later copies on the configured form.
                 Dim lOriginalFormID As Long = _typReportFormat.MELNEREXFormID
                 _typReportFormat.MELNEREXFormID = typOverride.MELNEREXFormID
+                If Not bCheckData Then hstOverrideCriteria = hstFilterCriteria
                 bResult = PrintLANTAVIAFormsReport(hstOverrideCriteria, typCopy, Replacements)
-                RemoveHastTableValues(hstFilterCriteria, hstOverrideCriteria)
+                If bCheckData Then
+                    RemoveHastTableValues(hstFilterCriteria, hstOverrideCriteria)
+                Else
+                    hstFilterCriteria = Nothing
+                End If
                 _typReportFormat.MELNEREXFormID = lOriginalFormID
             End If
 
