@@ -134,11 +134,9 @@ Public Class clsLanguage
 
     Public Shared Function GetLanguages(ByVal typConnection As IConnectionVars) As DataSet
         Try
-            ' A dataset is returned only when the current language is the default one. In every
-            ' other case the result is Nothing.
-            If typConnection.chlHandler.Language.CurrentLanguageID = typConnection.chlHandler.Language.DefaultLanguageID Then
-                Return Search_Language(typConnection, " ORDER BY [Description] ")
-            End If
+            ' A dataset is returned whatever the current language. The result is Nothing only
+            ' after an exception.
+            Return Search_Language(typConnection, " ORDER BY [Description] ")
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
             Return Nothing
