@@ -21,12 +21,12 @@ Public Class clsLoginAudit
         Dim typLoginAudit As New cls_LoginAudit
 
         Try
-            ' Fields are filled only when the result is True. Any other result returns the new
+            ' Fields are filled only when the result is False. Any other result returns the new
             ' object with default values, never Nothing.
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case LANTAVIA.Enums.TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
-                Case LANTAVIA.Enums.TrueFalseErrorType.True
+                Case LANTAVIA.Enums.TrueFalseErrorType.False
 
                     ' lRow defaults to 0, the first row. An index past the last row throws and is
                     ' reported by the Catch.
@@ -72,9 +72,13 @@ Public Class clsLoginAudit
 
             sSQL = GetSQL_Insert_LoginAudit(typLoginAudit, typConnection)
 
-            InsertLoginAudit = typConnection.dbcConnector.ExecSQL(sSQL)
+            ' A build failure has already been reported and its text only logs, so it never counts
+            ' as an insert.
+            Dim bBuilt As Boolean = Not sSQL.StartsWith("EXEC LogCriticalError ")
 
-            If Not InsertLoginAudit Then
+            InsertLoginAudit = typConnection.dbcConnector.ExecSQL(sSQL) AndAlso bBuilt
+
+            If Not InsertLoginAudit AndAlso bBuilt Then
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
             End If
 
