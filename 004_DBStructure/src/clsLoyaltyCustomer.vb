@@ -353,6 +353,7 @@ Public Class clsLoyaltyCustomer
             Return New cls_LoyaltyCustomer
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            Return New cls_LoyaltyCustomer
         End Try
     End Function
 
@@ -413,7 +414,7 @@ Public Class clsLoyaltyCustomer
             Else
                 ' sSearch2 is only checked here, as part of the test that at least one search
                 ' value was given.
-                If sCode = "" And sSearch1 = "" And sSearch2 = "" Then Return False
+                If sCode = "" And sDescription = "" And sSearch1 = "" And sSearch2 = "" Then Return False
                 ' Only active members are searched by Code or Description. The inner query is
                 ' aliased back to [LoyaltyCustomer] so the outer WHERE can use plain column
                 ' names.
@@ -508,7 +509,7 @@ Public Class clsLoyaltyCustomer
     ''' </summary>
     Public Shared Function SetActive(ByVal lLoyaltyCustomerID As Long, ByVal bActive As Boolean, ByVal typConnection As IConnectionVars) As Boolean
 
-        Dim bReturn As Boolean = True
+        Dim bReturn As Boolean = False
 
         Try
             Dim iActive As Integer = LANTAVIA.Enums.YesNoType.Yes
@@ -534,7 +535,7 @@ Public Class clsLoyaltyCustomer
         End Try
 
         ' Returns the result of ExecSQL. When an exception is caught it stays at its starting
-        ' value of True.
+        ' value of False.
         Return bReturn
     End Function
 
