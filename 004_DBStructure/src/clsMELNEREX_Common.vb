@@ -241,22 +241,22 @@ Public Class clsMELNEREX_Common
                 ' existing one is filled in place.
                 newConnPM = New MsSqlConnectionParameters()
             End If
-            Dim conCleanConnection As SqlConnection = _typConnection.dbcConnector.GetNewConnection()
+            Using conCleanConnection As SqlConnection = _typConnection.dbcConnector.GetNewConnection()
 
-            Dim connString As String = conCleanConnection.ConnectionString
-            ' False selects the standard connection string rules rather than ODBC rules.
-            Dim bldrConnProperties As New System.Data.Common.DbConnectionStringBuilder(False)
-            bldrConnProperties.ConnectionString = connString
+                Dim connString As String = conCleanConnection.ConnectionString
+                ' False selects the standard connection string rules rather than ODBC rules.
+                Dim bldrConnProperties As New System.Data.Common.DbConnectionStringBuilder(False)
+                bldrConnProperties.ConnectionString = connString
 
-            ' Always SQL Server authentication, so the user and password copied below are what the
-            ' export connection logs in with.
-            newConnPM.AuthorizationType = MsSqlAuthorizationType.SqlServer
-            newConnPM.UserName = CStr(bldrConnProperties.Item("user id"))
-            newConnPM.Password = CStr(bldrConnProperties.Item("password"))
-            newConnPM.DatabaseName = CStr(bldrConnProperties.Item("initial catalog"))
-            newConnPM.ServerName = CStr(bldrConnProperties.Item("data source"))
+                ' Always SQL Server authentication, so the user and password copied below are what the
+                ' export connection logs in with.
+                newConnPM.AuthorizationType = MsSqlAuthorizationType.SqlServer
+                newConnPM.UserName = CStr(bldrConnProperties.Item("user id"))
+                newConnPM.Password = CStr(bldrConnProperties.Item("password"))
+                newConnPM.DatabaseName = CStr(bldrConnProperties.Item("initial catalog"))
+                newConnPM.ServerName = CStr(bldrConnProperties.Item("data source"))
 
-            conCleanConnection.Dispose()
+            End Using
             Return True
 
         Catch ex As Exception
