@@ -45,7 +45,12 @@ Public Class clsMELNEREX_View
         Return False
       End If
       blnSuccess = typConnection.dbcConnector.ExecTransaction(strSQL)
-      strSQL = "ALTER VIEW " & QuoteViewName(cls_MELNEREX_View.Prefix & typMELNEREX_View.Name) & " AS " & typMELNEREX_View.SQL_Statement
+      If Not ViewExists_InDB(cls_MELNEREX_View.Prefix & typMELNEREX_View.Name, typConnection) Then
+        strSQL = "CREATE VIEW "
+      Else
+        strSQL = "ALTER VIEW "
+      End If
+      strSQL &= QuoteViewName(cls_MELNEREX_View.Prefix & typMELNEREX_View.Name) & " AS " & typMELNEREX_View.SQL_Statement
       If blnSuccess Then blnSuccess = typConnection.dbcConnector.ExecSQL(strSQL)
       If blnSuccess Then
         blnSuccess = typConnection.dbcConnector.CommitTransaction()
