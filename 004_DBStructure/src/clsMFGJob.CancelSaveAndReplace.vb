@@ -352,6 +352,9 @@ Partial Public Class clsMFGJob
             '============================================
             sSQL = "DELETE FROM MFG_JobCompleteLine WHERE JobID = " & typJob.ID
             bValid = _dbcConnector.ExecTransaction(sSQL)
+            If Not bValid Then
+                Return False
+            End If
 
             'DBStruct 1.9 include further option to save partial completions
             ' DBStruct 1.97 ObjectState parameter
