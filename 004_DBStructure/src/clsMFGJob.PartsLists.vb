@@ -128,7 +128,7 @@ Partial Public Class clsMFGJob
         Dim strUpdateSQL As String
         Try
             strUpdateSQL = ""
-            strUpdateSQL = "UPDATE MFG_Job SET PrintVersion = " & iVersion & " WHERE ID = " & lJobID
+            strUpdateSQL = "UPDATE MFG_Job SET PrintVersion = " & iVersion & " WHERE ID = " & lJobID & vbNewLine
             strUpdateSQL = strUpdateSQL & "UPDATE MFG_JobVariance SET PrintVersion = " & iVersion & vbNewLine
             ' Only variances not yet stamped (PrintVersion 0) take this version, so lines
             ' issued on an earlier print keep theirs.
@@ -526,7 +526,7 @@ Partial Public Class clsMFGJob
                     ' Fixed twelve-place formatting gives the same length after the point for
                     ' every value, so the rounding precision does not depend on
                     ' decBomQtyPerUnit.
-                    sThisQty = decBomQtyPerUnit.ToString("0.000000000000")
+                    sThisQty = decBomQtyPerUnit.ToString("0.000000000000", System.Globalization.CultureInfo.InvariantCulture)
                     iDecimals = Len(sThisQty.Substring(sThisQty.IndexOf(".")))
 
                     ' Example: standard 10 for a job of 5 with variance -10, picking for 2
