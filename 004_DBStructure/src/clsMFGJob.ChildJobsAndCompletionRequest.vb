@@ -36,12 +36,12 @@ Partial Public Class clsMFGJob
                 bRtn = typConnection.dbcConnector.ExecTransaction(sSQLd)
             End If
 
-            ' Errors here are swallowed. lNewChassisID then stays 0 and the link step below is
-            ' skipped.
+            ' Errors here set bRtn to False, so the link step below is skipped and False is
+            ' returned.
             Try 'maybe chassis assigned to new one
                 ' This string comparison is false for an empty or Nothing chassis number, so no
                 ' chassis is looked up or created.
-                If sNewChassisNo > " " And lNewChassisID = 0 Then
+                If bRtn = True And sNewChassisNo > " " And lNewChassisID = 0 Then
                     Dim datChassis As New LANTAVIA.Entities.cls_MFG_Chassis
                     Dim typChassis As New DBStructure.clsMFGChassis
                     datChassis = typChassis.GetMFG_Chassis(" WHERE Code = '" & Replace(sNewChassisNo, "'", "''") & "'", typConnection)
@@ -66,8 +66,10 @@ Partial Public Class clsMFGJob
 
                 End If
             Catch ex As Exception
+                typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+                bRtn = False
             End Try
-            If lJobID > 0 And lNewChassisID > 0 Then
+            If bRtn = True And lJobID > 0 And lNewChassisID > 0 Then
                 sSQLd = "UPDATE MFG_Chassis set JobID = " & lJobID & " where ID = " & lNewChassisID
                 ' Only a chassis with no job is claimed, so this never takes a chassis from
                 ' another job.
@@ -93,6 +95,9 @@ Partial Public Class clsMFGJob
 
         Catch ex As Exception
             clsCommonFunctions.DebugWriteline("clsMFGJob(2210)" & ex.Message)
+            If bWithinTxn = False Then
+                typConnection.dbcConnector.RollbackTransaction()
+            End If
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
             Return False
         End Try
@@ -114,11 +119,11 @@ Partial Public Class clsMFGJob
             sSQL = "SELECT "
             sSQL &= " ID "
             sSQL &= " from MFG_Job "
-            sSQL &= " WHERE TopMostJobID = " & lJobID
+            sSQL &= " WHERE (TopMostJobID = " & lJobID
             sSQL &= " Or ParentJobID = " & lJobID
             ' The result is a comma-separated ID list in ID order, for example "12, 15, 20". It is
             ' empty when nothing matches or an error occurs.
-            sSQL &= " Or ID = " & lJobID & ControlChars.NewLine
+            sSQL &= " Or ID = " & lJobID & ")" & ControlChars.NewLine
             If bIncludeInProgress = False Then
                 sSQL &= " AND StatusID <> " & lInProgressStatusID
             End If
@@ -350,6 +355,7 @@ Partial Public Class clsMFGJob
             Dim lNotRequiredStatusID As Long = clsParamVar.GetID(_typConnection, "MFG_JOB_STATUS", -1) 'Job status - NOT REQUIRED
             Dim lThirdStatusID As Long = clsParamVar.GetID(_typConnection, "MFG_JOB_STATUS", 3) 'Job status - 3rd status not used
             Dim sStatusIDList As String = lCompleteStatusID & ", " & lNotRequiredStatusID & ", " & lThirdStatusID
+            Dim sNewPercent As String = decNewPercent.ToString(System.Globalization.CultureInfo.InvariantCulture)
 
 
             ' Wastage is reversed before the new rate is applied, so it never compounds. Example:
@@ -378,17 +384,17 @@ Partial Public Class clsMFGJob
 
 
             'now assign new Wastage %
-            sSQL = "  UPDATE MFG_JobProcess set Quantity = Quantity * (1+ (" & decNewPercent & " * .01)) "
-            sSQL &= ", SOHQuantity = SOHQuantity * (1+ (" & decNewPercent & " * .01)) "
-            sSQL &= ", WastagePercentApplied = " & decNewPercent
+            sSQL = "  UPDATE MFG_JobProcess set Quantity = Quantity * (1+ (" & sNewPercent & " * .01)) "
+            sSQL &= ", SOHQuantity = SOHQuantity * (1+ (" & sNewPercent & " * .01)) "
+            sSQL &= ", WastagePercentApplied = " & sNewPercent
             sSQL &= " WHERE EXISTS(Select JOB.ID from MFG_Job JOB WHERE JOB.ID = JobID AND JOB.StatusID NOT IN (" & sStatusIDList & ") AND ScheduledStartDate > GETDATE() )"
             sSQL &= "   AND EXISTS(Select PPRC.ID from MFG_JobProcess PPRC WHERE PPRC.ID = MFG_JobProcess.ParentID AND PPRC.DebitAssemblyOnly <> 1)"
             sSQL &= "   AND MFG_JobProcess.ProductID = " & lProductID
             If Not _dbcConnector.ExecSQL(sSQL) Then Return False
 
 
-            sSQL = "UPDATE MFG_JobOperation set Quantity = Quantity * (1+ (" & decNewPercent & " * .01)) "
-            sSQL &= ", WastagePercentApplied = " & decNewPercent
+            sSQL = "UPDATE MFG_JobOperation set Quantity = Quantity * (1+ (" & sNewPercent & " * .01)) "
+            sSQL &= ", WastagePercentApplied = " & sNewPercent
             sSQL &= " WHERE EXISTS(Select JOB.ID from MFG_Job JOB WHERE JOB.ID = JobID AND JOB.StatusID NOT IN (" & sStatusIDList & ") AND ScheduledStartDate > GETDATE() )"
             sSQL &= "   AND MFG_JobOperation.ProductID = " & lProductID
             If Not _dbcConnector.ExecSQL(sSQL) Then Return False
@@ -396,6 +402,7 @@ Partial Public Class clsMFGJob
 
         Catch ex As Exception
             _chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            Return False
         End Try
 
         Return True
@@ -437,6 +444,7 @@ Partial Public Class clsMFGJob
         '  and the gui could pick up SCHEDULE lines that the user highlights and issue complete jobs for those
         Dim sReturn As String = ""
         Dim rsDS As DataSet
+        Dim bTxnOpen As Boolean = False
         Try
             Dim sSQL As String = ""
             Dim sJobIDs As String = ""
@@ -481,6 +489,7 @@ Partial Public Class clsMFGJob
             clsCommonFunctions.DebugWriteline("clsMFGJob(3209) start update for main job " & lJobID & " " & Format(Date.Now, "hh:mm:ss"))
             If bWithinTxn = False Then
                 _typConnection.dbcConnector.BeginTransaction()
+                bTxnOpen = True
             End If
 
             sSQL = "UPDATE MFG_Job SET "
@@ -501,9 +510,12 @@ Partial Public Class clsMFGJob
                 sSQL &= " AND StatusID <> " & lCompleteStatusID
             End If
 
-            _dbcConnector.ExecTransaction(sSQL)
+            If Not _dbcConnector.ExecTransaction(sSQL) Then
+                Throw New ApplicationException("Completion request update failed for job " & lJobID)
+            End If
             If bWithinTxn = False Then
                 _typConnection.dbcConnector.CommitTransaction()
+                bTxnOpen = False
             End If
 
             clsCommonFunctions.DebugWriteline("clsMFGJob(3229) update completed " & lJobID & " " & Format(Date.Now, "hh:mm:ss"))
@@ -512,6 +524,9 @@ Partial Public Class clsMFGJob
 
         Catch ex As Exception
             _chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            If bTxnOpen Then
+                _typConnection.dbcConnector.RollbackTransaction()
+            End If
             sReturn = ex.Message
         End Try
 
