@@ -404,7 +404,7 @@ Partial Public Class clsMFGJob
                             decAmountToReduce = decJobPartQty - decCurrQuantity
                             decCurrQuantity = 0
                         Else
-                            decCurrQuantity = decCurrQuantity - decAmountToReduce
+                            decCurrQuantity = decCurrQuantity - decJobPartQty
                             decAmountToReduce = 0
                         End If
 
@@ -453,8 +453,9 @@ Partial Public Class clsMFGJob
     ''' <param name="lJobID">JobID that we want cancelled</param>
     ''' <param name="bAndChildJobs">We can cancel the child jobs (set as default value or not</param>
     Public Function MFGJobCancel(ByVal lJobID As Long, Optional ByVal bAndChildJobs As Boolean = 1, Optional bRemove As Boolean = False) As String
-        ' Cancels every job returned by GetAllChildJobs. With bRemove, a cancelled job's rows are
-        ' deleted from its related tables and then the job row itself.
+        ' Cancels the job and, with bAndChildJobs, every other job returned by GetAllChildJobs.
+        ' With bRemove, a cancelled job's rows are deleted from its related tables and then the
+        ' job row itself.
         Dim lChildJob As Long = 0
         Dim dtsChildJobs As DataSet
         Dim typMfgJob As New LANTAVIA.Entities.cls_MFG_Job
@@ -467,6 +468,7 @@ Partial Public Class clsMFGJob
             dtsChildJobs = GetAllChildJobs(lJobID, True, False)
             For Each rowJobID As DataRow In dtsChildJobs.Tables(0).Rows
                 lChildJob = CLng(rowJobID(0))
+                If Not bAndChildJobs AndAlso lChildJob <> lJobID Then Continue For
                 blnCancel = CancelJob(lChildJob, True)
 
                 ' Dependent tables are cleared before the MFG_Job row. blnCancel is overwritten by
@@ -546,6 +548,8 @@ Partial Public Class clsMFGJob
             End If
 
             If typMFGJob.VarianceLines.Length = 0 Then Return dtsVarAlloc
+
+            dtvBOMPart = GetBOMParts(typMFGJob, decThisCompleted, True)
 
             Dim lRowType As Integer
 
