@@ -113,6 +113,8 @@ Partial Public Class clsMFGJob
                         ' the usage.
                         typPartsUsedItem.PickedQty = 0
                         typMFGJob.CompletionPartsUsed.Add(typPartsUsedItem)
+                        decQty -= typPartsUsedItem.UsedQty
+                        If decQty <= 0 Then Exit For
                     Next
                 End If
             Next
@@ -169,9 +171,9 @@ Partial Public Class clsMFGJob
                 typPartsUsedItem.UOMID = clsProdAltUOM.GetProductSOH_UOMID(_typConnection, lProductID)
             End If
             typPartsUsedItem.PickedQty = 0
-            ' This adds to the UsedQty already on the copied first row. For example, a row
-            ' already at Used 4 with 10 needed becomes 14.
-            typPartsUsedItem.UsedQty += decQtyNeeded
+            ' This replaces the UsedQty copied from the first row with the need. For example, a row
+            ' already at Used 4 with 10 needed becomes 10.
+            typPartsUsedItem.UsedQty = decQtyNeeded
             typPartsUsedItem._ReasonID = lReasonID
             typMFGJob.CompletionPartsUsed.Add(typPartsUsedItem)
         Catch ex As Exception
@@ -357,7 +359,7 @@ Partial Public Class clsMFGJob
                         ' A reallocation to NewProductID credits the original product and
                         ' debits the new one. For example, ThisAllocation 5 from product A to
                         ' B gives A -5 and B +5 in the dictionary.
-                        If .Item("NewProductID") > 0 Then decUsed = (decUsed * -1)
+                        If Val(.Item("NewProductID").ToString) > 0 Then decUsed = (decUsed * -1)
                         If dicPartsNeeded.ContainsKey(.Item("ProductID")) Then
                             dicPartsNeeded(.Item("ProductID")).UsedQty += decUsed
                         Else
