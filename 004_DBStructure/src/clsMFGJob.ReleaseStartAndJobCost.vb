@@ -103,8 +103,11 @@ Partial Public Class clsMFGJob
             ' A missing sender address or subject skips the mail silently.
             If sEmailAdd <> "" And sSubject <> "" Then
                Dim typMail As New clsMail(sEmailAdd)
-               typMail.SendMail(sMsg, sContent, sSubject, sEmailGroup, "", "", True, Nothing)
-               typMail.Dispose()
+               Try
+                  typMail.SendMail(sMsg, sContent, sSubject, sEmailGroup, "", "", True, Nothing)
+               Finally
+                  typMail.Dispose()
+               End Try
             End If
          End If
 
