@@ -91,10 +91,18 @@ Partial Public Class clsMFGJob
                         ' committed straight away. A later rollback of the job transaction does
                         ' not undo the number generation.
                         Dim typSeparateConnection As IConnectionVars = clsCommonFunctions.CloneConnection(typConnection)
-                        typSeparateConnection.dbcConnector.BeginTransaction()
-                        sJobNumber = clsCommonNumber.GenerateCommonNumber(typSeparateConnection)
-                        typSeparateConnection.dbcConnector.CommitTransaction()
-                        CType(typSeparateConnection, IDisposable).Dispose()
+                        Try
+                            typSeparateConnection.dbcConnector.BeginTransaction()
+                            sJobNumber = clsCommonNumber.GenerateCommonNumber(typSeparateConnection)
+                            ' An empty string means GenerateCommonNumber failed (it reports the error itself).
+                            If sJobNumber = "" Then Throw New Exception("No job number was generated.")
+                            typSeparateConnection.dbcConnector.CommitTransaction()
+                        Catch
+                            typSeparateConnection.dbcConnector.RollbackTransaction()
+                            Throw
+                        Finally
+                            CType(typSeparateConnection, IDisposable).Dispose()
+                        End Try
                     End If
                 Else
 
@@ -111,8 +119,11 @@ Partial Public Class clsMFGJob
                     End If
                 End If
             Catch ex As Exception
-                ' The insert still goes ahead with whatever sJobNumber holds at this point.
+                ' No job is inserted when the job number cannot be obtained.
                 clsCommonFunctions.DebugWriteline("--clsMFGJob(275) ***ERR getting JobNumber: " & sJobNumber & " Level:" & iLevel & " JobID:" & typMFG_Job.ID)
+                If bWithinTxn = False Then typConnection.dbcConnector.RollbackTransaction()
+                typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+                Return False
             End Try
 
             Try
@@ -431,9 +442,10 @@ Partial Public Class clsMFGJob
             Dim clsSlaveMFGJob As New clsMFGJob(typConnection)
 
             bOK = True
-            ' If BeginTransaction fails, Exit Try leaves with bOK True and no job inserted.
+            ' If BeginTransaction fails, Exit Try leaves with bOK False and no job inserted.
             If Not bWithinTxn Then
                 If typConnection.dbcConnector.BeginTransaction = False Then
+                    bOK = False
                     Exit Try
                 End If
             End If
@@ -443,6 +455,9 @@ Partial Public Class clsMFGJob
             If Not bWithinTxn Then
                 If bOK Then
                     bOK = typConnection.dbcConnector.CommitTransaction
+                End If
+                If bOK = False Then
+                    typConnection.dbcConnector.RollbackTransaction()
                 End If
             End If
 
