@@ -113,6 +113,8 @@ Public Class clsMFGJobExtMovement
                 strSQL += "  [JobID] = " & .JobID
                 strSQL += ", [OperationID] = " & .OperationID
                 strSQL += ", [ReadyQty] = " & .ReadyQty
+                strSQL += ", [OffsiteQty] = " & .OffsiteQty
+                strSQL += ", [ProcessedQty] = " & .ProcessedQty
                 strSQL += ", [SurplusQty] = " & .SurplusQty
                 strSQL += ", [DateRequired] = " & _dbcConnector.Date2SQL(.DateRequired)
 
