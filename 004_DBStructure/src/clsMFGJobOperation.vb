@@ -1,6 +1,7 @@
 Imports CentralHandlerLibrary
 Imports ManageParameters
 Imports Multilingual
+Imports System.Globalization
 Public Class clsMFGJobOperation
 
     Private _chlHandler As Handler
@@ -71,7 +72,7 @@ Public Class clsMFGJobOperation
                 End If
                 ' Val turns a null or empty value into 0 here. The plain CLng, CDbl and CDec
                 ' conversions above and below throw on a null column instead.
-                typMFGJobOperation.ActualHours = CDec(Val(dtwView("ActualHours").ToString))
+                typMFGJobOperation.ActualHours = CDec(Val(Convert.ToString(dtwView("ActualHours"), CultureInfo.InvariantCulture)))
                 typMFGJobOperation.OperationStatusID = CLng(Val(dtwView("OperationStatusID").ToString))
                 typMFGJobOperation.BlockText = dtwView("BlockText").ToString
 
@@ -187,28 +188,28 @@ Public Class clsMFGJobOperation
                 sSQL = sSQL & "  " & .OperationNo
                 sSQL = sSQL & ", " & .WorkCentreID
                 sSQL = sSQL & ", " & _dbcConnector.Str2SQL(.OperationDesc)
-                sSQL = sSQL & ", " & .SetupHours
-                sSQL = sSQL & ", " & .FabricationHours
-                sSQL = sSQL & ", " & .ActualSetupHours
-                sSQL = sSQL & ", " & .ActualFabHours
+                sSQL = sSQL & ", " & .SetupHours.ToString(CultureInfo.InvariantCulture)
+                sSQL = sSQL & ", " & .FabricationHours.ToString(CultureInfo.InvariantCulture)
+                sSQL = sSQL & ", " & .ActualSetupHours.ToString(CultureInfo.InvariantCulture)
+                sSQL = sSQL & ", " & .ActualFabHours.ToString(CultureInfo.InvariantCulture)
                 sSQL = sSQL & ", " & .JobID
                 sSQL = sSQL & ", " & .BOMNodeID
                 sSQL = sSQL & ", " & .ProductID
-                sSQL = sSQL & ", " & .Quantity
+                sSQL = sSQL & ", " & .Quantity.ToString(CultureInfo.InvariantCulture)
                 sSQL = sSQL & ", " & _dbcConnector.Str2SQL(.ProductDesc)
                 sSQL = sSQL & ", " & .RoutingOpID
-                sSQL = sSQL & ", " & .ProcessUnitCost
-                sSQL = sSQL & ", " & .ProcessTotalCost
+                sSQL = sSQL & ", " & .ProcessUnitCost.ToString(CultureInfo.InvariantCulture)
+                sSQL = sSQL & ", " & .ProcessTotalCost.ToString(CultureInfo.InvariantCulture)
                 ' Only the date part is stored; any time of day is dropped. A date never set, as
                 ' Populate_MFG_JobOperation leaves it for a null column, reaches Date2SQL as
                 ' Date's default value, not as NULL.
                 sSQL = sSQL & ", " & _dbcConnector.Date2SQL(.StartDate.Date)
                 sSQL = sSQL & ", " & _dbcConnector.Date2SQL(.EndDate.Date)
-                sSQL = sSQL & ", " & .ActualHours
+                sSQL = sSQL & ", " & .ActualHours.ToString(CultureInfo.InvariantCulture)
                 sSQL = sSQL & ", " & .OperationStatusID
                 sSQL = sSQL & ", " & _dbcConnector.Str2SQL(.BlockText)
                 sSQL = sSQL & ", " & .OriginalProductID
-                sSQL = sSQL & ", " & .WastagePercentApplied
+                sSQL = sSQL & ", " & .WastagePercentApplied.ToString(CultureInfo.InvariantCulture)
                 sSQL = sSQL & ", " & _dbcConnector.Str2SQL(.MoveTo)
                 sSQL = sSQL & ", " & _dbcConnector.Str2SQL(.DrawingReference)
                 sSQL = sSQL & " ) "
@@ -234,21 +235,21 @@ Public Class clsMFGJobOperation
                 sSQL = sSQL & "  [OperationNo] = " & .OperationNo
                 sSQL = sSQL & ", [WorkCentreID] = " & .WorkCentreID
                 sSQL = sSQL & ", [OperationDesc] = " & _dbcConnector.Str2SQL(.OperationDesc)
-                sSQL = sSQL & ", [SetupHours] = " & .SetupHours
-                sSQL = sSQL & ", [FabricationHours] = " & .FabricationHours
-                sSQL = sSQL & ", [ActualSetupHours] = " & .ActualSetupHours
-                sSQL = sSQL & ", [ActualFabHours] = " & .ActualFabHours
+                sSQL = sSQL & ", [SetupHours] = " & .SetupHours.ToString(CultureInfo.InvariantCulture)
+                sSQL = sSQL & ", [FabricationHours] = " & .FabricationHours.ToString(CultureInfo.InvariantCulture)
+                sSQL = sSQL & ", [ActualSetupHours] = " & .ActualSetupHours.ToString(CultureInfo.InvariantCulture)
+                sSQL = sSQL & ", [ActualFabHours] = " & .ActualFabHours.ToString(CultureInfo.InvariantCulture)
                 sSQL = sSQL & ", [JobID] = " & .JobID
                 sSQL = sSQL & ", [BOMNodeID] = " & .BOMNodeID
                 sSQL = sSQL & ", [ProductID] = " & .ProductID
-                sSQL = sSQL & ", [Quantity] = " & .Quantity
+                sSQL = sSQL & ", [Quantity] = " & .Quantity.ToString(CultureInfo.InvariantCulture)
                 sSQL = sSQL & ", [ProductDesc] = " & _dbcConnector.Str2SQL(.ProductDesc)
                 sSQL = sSQL & ", [RoutingOpID] = " & .RoutingOpID
-                sSQL = sSQL & ", [ProcessUnitCost] = " & .ProcessUnitCost
-                sSQL = sSQL & ", [ProcessTotalCost] = " & .ProcessTotalCost
+                sSQL = sSQL & ", [ProcessUnitCost] = " & .ProcessUnitCost.ToString(CultureInfo.InvariantCulture)
+                sSQL = sSQL & ", [ProcessTotalCost] = " & .ProcessTotalCost.ToString(CultureInfo.InvariantCulture)
                 sSQL = sSQL & ", [StartDate] = " & _dbcConnector.Date2SQL(.StartDate.Date)
                 sSQL = sSQL & ", [EndDate] = " & _dbcConnector.Date2SQL(.EndDate.Date)
-                sSQL = sSQL & ", [ActualHours] = " & .ActualHours
+                sSQL = sSQL & ", [ActualHours] = " & .ActualHours.ToString(CultureInfo.InvariantCulture)
                 sSQL = sSQL & ", [OperationStatusID] = " & .OperationStatusID
                 sSQL = sSQL & ", [BlockText] = " & _dbcConnector.Str2SQL(.BlockText)
                 sSQL = sSQL & ", [MoveTo] = " & _dbcConnector.Str2SQL(.MoveTo)
