@@ -16,7 +16,7 @@ Public Class clsMFGJobPartsUsed
     Private _dtsBinsPriority As DataSet
     Private _dtsBinsQty As DataSet
     ''' <summary>
-    ''' Cursor into _dtsBinsQty. Zero or less means the lists must be rebuilt.
+    ''' Cursor into _dtsBinsQty. Less than zero means the lists must be rebuilt.
     ''' </summary>
     Private _iBinCount As Integer = 0
     Private _dTotQtyInBins As Decimal = 0
@@ -489,10 +489,11 @@ Public Class clsMFGJobPartsUsed
             If flgOK Then flgOK = clsProductWarehouseBatchBin.UpdateStockLevels(lstTrans, typConnection, bAllowNegative, False, False)
 
             If flgOK Then
-                ' Lines whose shortfall was just picked are marked as fully picked. Surplus lines
-                ' keep their PickedQty for PutBackExcess.
+                ' Lines whose shortfall was just picked, and lines with a negative used quantity,
+                ' are marked as fully picked. Other surplus lines keep their PickedQty for
+                ' PutBackExcess.
                 sSQL = "UPDATE MFG_JobPartsUsed SET PickedQty = UsedQty WHERE JobID = " & typMfgJob.ID
-                sSQL &= " AND PickedQty - UsedQty < 0 "
+                sSQL &= " AND (PickedQty - UsedQty < 0 OR UsedQty < 0) "
                 flgOK = _dbcConnector.ExecTransaction(sSQL)
             End If
 
@@ -530,12 +531,13 @@ Public Class clsMFGJobPartsUsed
         Dim lAvlWCBinStockID As Int64 = 0
 
         Dim lNewBinStockID As Int64 = 0
+        Dim iNewBinRow, iAvlBinRow, iAvlWCBinRow As Integer
 
         Try
-            ' The bin lists and totals are rebuilt whenever _iBinCount is zero or less.
+            ' The bin lists and totals are rebuilt whenever _iBinCount is less than zero.
             ' AutoPickExtraNeeded sets it to -1 before each product line, so the lists always
             ' belong to the current product.
-            If _iBinCount <= 0 Then
+            If _iBinCount < 0 Then
 
                 Try
                     If Not _dtsBinsPriority Is Nothing Then _dtsBinsPriority.Clear()
@@ -607,9 +609,9 @@ Public Class clsMFGJobPartsUsed
                             Next
                         End If
                     End If
-                    ' The product-range result becomes the priority list only when no list exists
-                    ' yet.
-                    If _dtsBinsPriority Is Nothing Then
+                    ' The product-range result becomes the priority list when no list exists yet
+                    ' or the list is empty.
+                    If _dtsBinsPriority Is Nothing OrElse _dbcConnector.DatasetIsEmpty(_dtsBinsPriority) <> LANTAVIA.Enums.TrueFalseErrorType.None Then
                         _dtsBinsPriority = dtsPart
                         clsCommonFunctions.DebugWriteline("clsMFGJobParts(400)" & sql)
                     End If
@@ -723,10 +725,10 @@ Public Class clsMFGJobPartsUsed
                         sql &= " Order By BIN1.Code, Serial_Batch, useByDate, WHB.ID   "
 
                         dtsPart = _dbcConnector.GetDataSet(sql)
-                        ' While _dtsBinsQty is empty, this range's result replaces it as it
-                        ' stands. Only rows appended from later ranges feed the totals and
-                        ' candidate bins.
-                        If _dbcConnector.DatasetIsEmpty(_dtsBinsQty) = LANTAVIA.Enums.TrueFalseErrorType.None Then
+                        ' While _dtsBinsQty is empty, it takes this range's columns, so the rows of
+                        ' every range are appended and feed the totals and candidate bins.
+                        If _dbcConnector.DatasetIsEmpty(_dtsBinsQty) <> LANTAVIA.Enums.TrueFalseErrorType.None And _dbcConnector.DatasetIsEmpty(dtsPart) = LANTAVIA.Enums.TrueFalseErrorType.None Then _dtsBinsQty = dtsPart.Clone()
+                        If _dbcConnector.DatasetIsEmpty(dtsPart) = LANTAVIA.Enums.TrueFalseErrorType.None Then
                             'Add a new Row to the From Dataset
                             For j = 0 To dtsPart.Tables(0).Rows.Count - 1
                                 lprodWHID = dtsPart.Tables(0).Rows(j).Item("ID")
@@ -743,9 +745,7 @@ Public Class clsMFGJobPartsUsed
                                 _dTotQtyInBins += dBinQty
                                 If dBinQty > 0 And lNewBinStockID = 0 Then
                                     lNewBinStockID = lBinLocationID
-                                End If
-                                If lNewBinStockID = 0 Then
-                                    lNewBinStockID = lBinLocationID
+                                    iNewBinRow = _dtsBinsQty.Tables(0).Rows.Count - 1
                                 End If
                                 If sSource = "WC" Then
 
@@ -755,16 +755,18 @@ Public Class clsMFGJobPartsUsed
                                     ' 8, so the second bin is kept and the third is not.
                                     If dBinQty >= _dTotQtyInWCBins Then
                                         lAvlBinStockID = lBinLocationID
+                                        iAvlBinRow = _dtsBinsQty.Tables(0).Rows.Count - 1
                                     End If
                                     If lAvlWCBinStockID = 0 Then
                                         lAvlWCBinStockID = lBinLocationID
+                                        iAvlWCBinRow = _dtsBinsQty.Tables(0).Rows.Count - 1
                                     End If
                                 End If
 
                             Next
 
 
-                        Else
+                        ElseIf _dbcConnector.DatasetIsEmpty(_dtsBinsQty) <> LANTAVIA.Enums.TrueFalseErrorType.None Then
                             _dtsBinsQty = dtsPart
                         End If
 
@@ -785,13 +787,13 @@ Public Class clsMFGJobPartsUsed
         ' search walk the quantity rows below.
         If lAvlWCBinStockID > 0 Then
             If lAvlBinStockID > 0 Then
-                Return lAvlBinStockID
+                Return fncCandidateBin(iAvlBinRow)
             Else
-                Return lAvlWCBinStockID
+                Return fncCandidateBin(iAvlWCBinRow)
             End If
         Else
             If lNewBinStockID > 0 Then
-                Return lNewBinStockID
+                Return fncCandidateBin(iNewBinRow)
             Else
 
                 lBinLocationID = 0
@@ -909,6 +911,17 @@ Public Class clsMFGJobPartsUsed
 
     End Function
 
+    ''' <summary>
+    ''' Returns the bin of the given quantity row, lowers _dPickQty to that row's available
+    ''' quantity as the row walk does, and leaves the cursor on that row.
+    ''' </summary>
+    Private Function fncCandidateBin(ByVal iRow As Integer) As Int64
+        Dim dQty As Decimal = _dtsBinsQty.Tables(0).Rows(iRow).Item("AvailQty")
+        If dQty > 0 And dQty <> _dTotQtyInBins And dQty < _dPickQty Then _dPickQty = dQty
+        _iBinCount = iRow
+        Return _dtsBinsQty.Tables(0).Rows(iRow).Item("BinLocationID")
+    End Function
+
     Private Function PutBackExcess(typMfgJob As cls_MFG_Job, typConnection As LANTAVIA.Interfaces.IConnectionVars) As Boolean
         Dim flgOK As Boolean
         Try
@@ -946,7 +959,8 @@ Public Class clsMFGJobPartsUsed
                 'get data
                 typMFGJobParts = Populate_MFG_JobPartsUsed(dtvJobParts, i)
 
-                ' Non-inventory items are not filtered here.
+                ' Non-inventory items make no stock movement.
+                If typMFGJobParts._NonInventoryItem = LANTAVIA.Enums.YesNoType.Yes Then Continue For
                 Dim typProdWH As cls_WMS_ProdWH = clsProductWarehouse.GetWMS_ProdWH(typMfgJob.WarehouseID, lPrincipalID, typMFGJobParts.ProductID, typConnection)
 
 
@@ -954,9 +968,9 @@ Public Class clsMFGJobPartsUsed
 
                 typWMS_Trans.PrincipalID = lPrincipalID
                 typWMS_Trans.ProductID = typMFGJobParts.ProductID
-                ' Both rows keep FGWarehouseID as their warehouse. The WIP bin and the default bin
-                ' are looked up for WarehouseID.
-                typWMS_Trans.WarehouseID = typMfgJob.FGWarehouseID   'from the wip location
+                ' Both rows use WarehouseID, the warehouse in which the WIP bin and the default bin
+                ' are looked up.
+                typWMS_Trans.WarehouseID = typMfgJob.WarehouseID   'from the wip location
                 typWMS_Trans.BinLocationID = typWH.WIPBinLocationID
                 typWMS_Trans.Serial_Batch = typMFGJobParts.SerialBatch
                 typWMS_Trans.GradeID = typMFGJobParts.GradeID
@@ -984,6 +998,8 @@ Public Class clsMFGJobPartsUsed
                 lstTrans.Add(typWMS_Trans)
 
             Next
+
+            If lstTrans.Count = 0 Then Return True
 
             sSQL = clsStockTransaction.SaveStocktransactions(lstTrans, typConnection)
 
