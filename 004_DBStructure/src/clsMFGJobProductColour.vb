@@ -108,6 +108,7 @@ Public Class clsMFGJobProductColour
 				' unchanged.
 				If typMFG_JobProcess.ID > 0 Then
 					bResult = clsMFGJobProcess.UpdateMFG_JobSubstituteProductID(typConnection, typMFG_JobProcess, mySubstitution.ChangeToProductID, True, bDoNotUpdateCommitments)
+					If bResult = False Then Exit For
 				End If
 
 			Next mySubstitution
@@ -122,6 +123,7 @@ Public Class clsMFGJobProductColour
 			bResult = typConnection.dbcConnector.CommitTransaction()
 
 		Catch ex As Exception
+			typConnection.dbcConnector.RollbackTransaction()
 			typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, vbCritical)
 		End Try
 		Return bResult
@@ -761,6 +763,7 @@ Public Class clsMFGJobProductColour
 			sSQL = " DELETE FROM MFG_JobProductColour "
 			sSQL &= " WHERE ACTIVE = 0 AND JobID = " & typMFGJob.ID
 			typConnection.dbcConnector.ExecSQL(sSQL)
+			Return dtsDataset
 
 
 		Catch ex As Exception
