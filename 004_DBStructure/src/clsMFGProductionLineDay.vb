@@ -426,8 +426,9 @@ Public Class clsMFGProductionLineDay
             sSql = "SELECT TOP 1 MFG_ProductionLineDay.ID FROM MFG_ProductionLineDay "
             sSql = sSql & " INNER JOIN MFG_ProductionLineYear ON MFG_ProductionLineYear.ID = MFG_ProductionLineDay.ProductionLineYearID "
             sSql = sSql & " AND MFG_ProductionLineDay.Active = 1 AND MFG_ProductionLineYear.Active = 1 AND MFG_ProductionLineDay.DefaultDailyQty > 0 "
-            ' A non-empty result means some active day under an active year has a positive
-            ' quantity. A lookup error or exception also returns True.
+            sSql = sSql & " AND MFG_ProductionLineDay.DayDate = " & typConnection.dbcConnector.Date2SQL(dteDate)
+            ' A non-empty result means an active day on dteDate under an active year has a
+            ' positive quantity. A lookup error or exception also returns True.
             Select Case typConnection.dbcConnector.DatasetIsEmpty(typConnection.dbcConnector.GetDataSet(sSql))
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
