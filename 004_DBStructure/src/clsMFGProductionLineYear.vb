@@ -142,6 +142,7 @@ Public Class clsMFGProductionLineYear
                 sSQL &= " [StartDate] = " & typConnection.dbcConnector.Date2SQL(.EndDate.AddDays(1)) & " "
                 sSQL &= " WHERE "
                 sSQL &= " [StartDate] = " & typConnection.dbcConnector.Date2SQL(._EndDate_PreviousValue.AddDays(1)) & " "
+                sSQL &= " AND [ProductionLineID] = " & .ProductionLineID & " AND [Active] = 1 "
 
             End With
         Catch excError As Exception
