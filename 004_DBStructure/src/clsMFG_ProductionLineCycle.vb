@@ -118,7 +118,7 @@ Public Class clsMFG_ProductionLineCycle
             ' one active revision per save.
             If typMFG_ProductionLineCycle.ID > 0 Then
                 sSQL = "UPDATE MFG_ProductionLineCycle SET Active = 0 WHERE ID = " & typMFG_ProductionLineCycle.ID
-                bCompleted = typConnection.dbcConnector.ExecSQL(sSQL)
+                bCompleted = typConnection.dbcConnector.ExecTransaction(sSQL)
             End If
 
             If bCompleted Then
