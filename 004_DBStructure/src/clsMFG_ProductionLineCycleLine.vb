@@ -25,7 +25,9 @@ Public Class clsMFG_ProductionLineCycleLine
               .ProductLineCycleID = drwMFG_ProductionLineCycleLine.Item("ProductLineCycleID")
               .ProductionLineID = drwMFG_ProductionLineCycleLine.Item("ProductionLineID")
               .ProductGroupID = drwMFG_ProductionLineCycleLine.Item("ProductGroupID")
-              .Qty = drwMFG_ProductionLineCycleLine.Item("Qty")
+              If Not IsDBNull(drwMFG_ProductionLineCycleLine.Item("Qty")) Then
+                .Qty = drwMFG_ProductionLineCycleLine.Item("Qty")
+              End If
               .Position = drwMFG_ProductionLineCycleLine.Item("Position")
             End With
             lstMFG_ProductionLineCycleLines.Add(typProductionLineCycleLine)
