@@ -284,6 +284,7 @@ Public Class clsMFG_ProductionLineCycleVariant
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
+        Return New cls_MFG_ProductionLineCycleVariant
     End Function
 
     Public Shared Function GetMFG_ProductionLineCycleVariantList(sSearchClause As String, typConnection As IConnectionVars) As List(Of cls_MFG_ProductionLineCycleVariant)
