@@ -96,8 +96,13 @@ Public Class clsMFG_ProductionLineGroup
             ' along with the old ones.
             sDelete = "DELETE FROM MFG_ProductionLineGroup WHERE ProductionLineID = " & lProductionLineID
             bRes = typConnection.dbcConnector.ExecTransaction(sDelete)
+            If bRes = False Then
+                typConnection.dbcConnector.RollbackTransaction()
+                typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
+            End If
 
             For Each typProductionLineGroup As cls_MFG_ProductionLineGroup In typMFG_ProductionLineGroup
+                If bRes = False Then Exit For
                 sSQL = GetSQL_Insert_MFG_ProductionLineGroup(typProductionLineGroup, typConnection)
                 bRes = typConnection.dbcConnector.ExecTransaction(sSQL)
 
