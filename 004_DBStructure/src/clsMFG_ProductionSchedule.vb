@@ -374,8 +374,8 @@ Public Class clsMFG_ProductionSchedule
             dtsProductionLine = typConnection.dbcConnector.GetDataSet(sSQL)
 
 
-            ' Two progress units per production line.
-            _iProgressTotal = dtsProductionLine.Tables(0).Rows.Count * 2
+            ' One progress unit per production line, plus one at the end.
+            _iProgressTotal = dtsProductionLine.Tables(0).Rows.Count + 1
             RaiseEvent NumRecordsAffected(Nothing, New ProductionScheduleProgress(_iProgressTotal))
 
             If typConnection.dbcConnector.BeginTransaction = False Then
@@ -418,6 +418,7 @@ Public Class clsMFG_ProductionSchedule
                         Generate_ProductionSchedule = False
                         Exit For
                     End If
+                    Generate_ProductionSchedule = True
                     Continue For
                 End If
 
@@ -478,7 +479,7 @@ Public Class clsMFG_ProductionSchedule
                             'if we get here then there is an available slot
 
 
-                            With dtbCycleVariant(iRowIndex) 'Read the new variant from the Table
+                            With dtbCycleVariant.Rows(iRowIndex) 'Read the new variant from the Table
 
                                 ' _ScheduledQty on the variant row counts the units placed in this
                                 ' run. Once it reaches VariantQty, the next pass of the loop reads
@@ -494,11 +495,11 @@ Public Class clsMFG_ProductionSchedule
                                         .ID = 0
                                         .OnLineDate = typDay.DayDate
                                         .ProductionLineID = _lProductionLineID
-                                        .ProductID = dtbCycleVariant(iRowIndex)("ProductID")
-                                        .BOMID = dtbCycleVariant(iRowIndex)("BOMID")
+                                        .ProductID = dtbCycleVariant.Rows(iRowIndex)("ProductID")
+                                        .BOMID = dtbCycleVariant.Rows(iRowIndex)("BOMID")
                                         .ScheduleDate = dteRunNumberDate
                                         .StatusID = lVariantStatus
-                                        .ProductionLineCycleVariantID = dtbCycleVariant(iRowIndex)("ProductionLineCycleVariantID")
+                                        .ProductionLineCycleVariantID = dtbCycleVariant.Rows(iRowIndex)("ProductionLineCycleVariantID")
 
                                         ' The 1-based place on the day, counting units already
                                         ' scheduled before this run.
@@ -518,7 +519,7 @@ Public Class clsMFG_ProductionSchedule
                                         If Generate_ProductionSchedule = False Then Exit For
 
                                         .RunNumber = iVariantName
-                                        lVariantLineThis = Val(dtbCycleVariant(iRowIndex)("ProductLineCycleLineID"))
+                                        lVariantLineThis = Val(dtbCycleVariant.Rows(iRowIndex)("ProductLineCycleLineID"))
                                         ' A new run number starts whenever the cycle line changes.
                                         ' It also starts at the first unit of each production
                                         ' line, because the run name is reset before the day loop.
@@ -539,7 +540,7 @@ Public Class clsMFG_ProductionSchedule
                                         ' Both counters move only after the insert succeeds, so a
                                         ' failed insert leaves no slot or variant unit booked.
                                         typDay._ScheduledQty += 1
-                                        dtbCycleVariant(iRowIndex)("_ScheduledQty") += 1
+                                        dtbCycleVariant.Rows(iRowIndex)("_ScheduledQty") += 1
                                     End With
                                 End If
 
@@ -635,6 +636,7 @@ Public Class clsMFG_ProductionSchedule
             _iProgressTotal = dtvDataView.Count * 1.2
             RaiseEvent NumRecordsAffected(Nothing, New ProductionScheduleProgress(_iProgressTotal))
 
+            Update_ProductionSchedule = True
             dtvDataView.Sort = "RowNumber ASC"
             For Each drwView As DataRowView In dtvDataView
                 iRowIndex = iRowIndex + 1
@@ -648,6 +650,9 @@ Public Class clsMFG_ProductionSchedule
                     typCalendar.PeriodStartDate = _dteProductionLineStartDate
                     Update_ProductionSchedule = GetCalendarDays(typCalendar, _lProductionLineID, False, typConnection)
                     If Update_ProductionSchedule = False Then Continue For
+                    For Each typDay As cls_MFG_ProductionLineDay In typCalendar._Day
+                        If typDay.DefaultDailyStages <= 0 Then typDay.DefaultDailyStages = CInt(_dProductionLineDefaultDailyStages)
+                    Next
 
                     iDayRow = 0
                     sVariantName = ""
