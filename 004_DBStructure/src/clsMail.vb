@@ -19,7 +19,7 @@ Public Class clsMail
                     MyBase.SMTPServer = typParamsVar.TextField1
                 End If
                 If typParamsVar.NumField1 > 0 Then
-                    MyBase.Port = typParamsVar.NumField2
+                    MyBase.Port = typParamsVar.NumField1
                 End If
                 ' The user name and password are applied only when both are stored. EnableSSL is
                 ' also taken from FlagField2 only in this case, so it overrides the constructor's

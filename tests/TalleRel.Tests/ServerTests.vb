@@ -48,7 +48,7 @@ Public Class ServerTests
         ' The e-mail settings, read once and kept: live mode and this machine's SMTP port (the line statuses are in the seed).
         Dim dbcMain As DBConnector.SQLServer = MainDatabase()
         Assert.True(dbcMain.ExecSQL("INSERT INTO [Param] ([Param], [Code], [TextField1]) VALUES ('SYS_PREFERENCES', 'LIVE_MODE', '1') " &
-                                    "INSERT INTO [Param] ([Param], [Code], [Description], [TextField1], [NumField1], [NumField2], [NumField6]) VALUES ('EMAIL_SETUP', 'SMTP', 'server@example.com', '127.0.0.1', 1, @Port, 1)",
+                                    "INSERT INTO [Param] ([Param], [Code], [Description], [TextField1], [NumField1], [NumField6]) VALUES ('EMAIL_SETUP', 'SMTP', 'server@example.com', '127.0.0.1', @Port, 1)",
                                     New Hashtable From {{"@Port", cSmtpPort}}))
         dbcMain.CloseDatabase()
         _bPrepared = True
