@@ -86,7 +86,7 @@ Public Class clsMailMerge
             Dim strSQLStatement As StringBuilder
             Dim strWhereStatement As String = ""
             Dim lCustomerID As Int64
-            Dim bDataReady As Boolean = False
+            Dim bDataReady As Boolean = True
             Dim dtvMailMergeData As DataView
 
             'Get Grid Configuration
@@ -212,7 +212,6 @@ Public Class clsMailMerge
             End Select
 
 
-            If Not IsDBNull(strSQLStatement) Then bDataReady = True
             If Not bDataReady Then
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, "System failed to replace internal variable for SQL Statement [" & strGridConfigName & "].", MsgBoxStyle.Critical)
                 Exit Function
