@@ -117,6 +117,7 @@ Public Class clsMailMerge_SQLStatement
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dstGridInfo)
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                    Exit Try
                 Case TrueFalseErrorType.False
                     For intCounter As Integer = 0 To dstGridInfo.Tables(0).Rows.Count - 1
                         With dstGridInfo.Tables(0).Rows(intCounter)
