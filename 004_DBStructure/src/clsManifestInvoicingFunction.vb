@@ -37,7 +37,7 @@ Public Class clsManifestInvoicingFunction
         Try
             GetSQL_UpdateManifestFullyInvoicedStatusAndInvoiceTotal = " UPDATE [TMS_Manifest] SET [FullyInvoicedFlag] = " & CInt(ynFullyInvoiced)
 
-            GetSQL_UpdateManifestFullyInvoicedStatusAndInvoiceTotal &= " , InvoicedTotal = InvoicedTotal - " & decInvoiceAmount
+            GetSQL_UpdateManifestFullyInvoicedStatusAndInvoiceTotal &= " , InvoicedTotal = InvoicedTotal - " & decInvoiceAmount.ToString(System.Globalization.CultureInfo.InvariantCulture)
 
             GetSQL_UpdateManifestFullyInvoicedStatusAndInvoiceTotal &= " , CreditorInvoiceID = (SELECT CASE WHEN [TMS_Manifest].CreditorInvoiceID = " & lInvoiceID & " THEN 0 ELSE [TMS_Manifest].CreditorInvoiceID END) "
 
