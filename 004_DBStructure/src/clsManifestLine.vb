@@ -466,7 +466,7 @@ Public Class clsManifestLine
 
         Try
             Dim sSQL As String = ""
-            sSQL = GetSQL_TMS_ManifestLine(" WHERE " & sCondition, typConnection)
+            sSQL = GetSQL_TMS_ManifestLine(" WHERE " & sCondition & If(sOrderBy <> "", " ORDER BY " & sOrderBy, ""), typConnection)
 
             Dim dt As DataTable = typConnection.dbcConnector.GetDataTable(sSQL)
             If dt Is Nothing OrElse dt.Columns.Count = 0 Then
