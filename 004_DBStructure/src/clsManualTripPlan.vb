@@ -91,7 +91,12 @@ Implements iGetDetails
             ' can refer to the plan by the same variable in both batches.
             Dim sSQL As String = "DECLARE @TripPlanID AS BIGINT" & vbNewLine
             sSQL &= String.Format("SELECT @TripPlanID = {0}", typTMS_ManualTripPlan.ID) & vbNewLine
-            sSQL &= GetSQL_Update_TMS_ManualTripPlan(typTMS_ManualTripPlan, typConnection)
+            Dim sHeaderSQL As String = GetSQL_Update_TMS_ManualTripPlan(typTMS_ManualTripPlan, typConnection)
+            If sHeaderSQL = "" Then
+                typConnection.dbcConnector.RollbackTransaction()
+                Return False
+            End If
+            sSQL &= sHeaderSQL
 
             For Each lline As cls_TMS_ManualTripPlanLine In typTMS_ManualTripPlan._PlanLines
                 ' A line with ID -1 is new and gets inserted, and a positive ID is updated. Any
@@ -279,8 +284,8 @@ Implements iGetDetails
 
         Try
             With typTMS_ManualTripPlan
-                ' An empty TripPlanNo is reported and yields empty text, so the update batch
-                ' carries no header UPDATE.
+                ' An empty TripPlanNo is reported and yields empty text, and the caller then runs
+                ' no update.
                 If .TripPlanNo = "" Then
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, "[TripPlanNo] cannot be empty.", MsgBoxStyle.Critical)
                     Return sSQL
