@@ -485,12 +485,13 @@ Public Class clsSubcontractorPaymentHeader
     End Function
     ''' <summary>
     ''' Marks many payments printed in one statement. For IDs {12, 15, 20} the clause becomes
-    ''' "WHERE [ID] IN ( 12, 15, 20 )", and duplicate IDs do no harm. An empty list yields "IN (
-    ''' )", which the server rejects, so the call reports an error and returns False.
+    ''' "WHERE [ID] IN ( 12, 15, 20 )", and duplicate IDs do no harm. An empty list marks
+    ''' nothing and returns True.
     ''' </summary>
     Shared Function UpdatePrintedFlag(ByVal lstPaymentIDs As List(Of Long), ByVal typConnection As IConnectionVars) As Boolean
         Dim bReturn As Boolean = False
         Try
+            If lstPaymentIDs.Count = 0 Then Return True
             Dim strSQL As String = ""
             strSQL = " UPDATE [SubcontractorPaymentHeader] "
             strSQL &= " SET [Printed] = " & 1
