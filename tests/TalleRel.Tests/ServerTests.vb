@@ -146,6 +146,10 @@ Public Class ServerTests
         Finally
             svcServer.StopAsServiceManagerDoes()
         End Try
+
+        ' With the web host stopped the file cannot be sent, and the save says so.
+        Dim typUnsent As New cls_DocumentStorage With {.Description = "Invoice 43", .Filename = "Invoice 43.pdf", ._FileContent = {37, 80, 68, 70}, ._FileContent_Changed = True}
+        Assert.False(DBStructure.clsDocumentStorage.InsertDocumentStorage(typUnsent, Client.Mod_Start.gtypConnection))
     End Sub
 
     Private Shared Function Exchange(ByVal stmClient As NetworkStream, ByVal sMessage As String) As String
