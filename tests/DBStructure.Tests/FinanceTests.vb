@@ -295,6 +295,15 @@ Public Class FinanceTests
         End Using
         Assert.Equal({"1|1|1500", "2|1|1750.5", "1|2|300", "2|2|320"}, ReadLines("SELECT [GLPeriodID], [GLAccountID], [BudgetAmount] FROM [FMS_GL_MonthlyMovement] ORDER BY [GLAccountID], [GLPeriodID]"))
         Assert.Equal({"1|1|1", "1|2|1"}, ReadLines("SELECT [GLYearID], [GLAccountID], [GLLocationID] FROM [FMS_GL_Budget] ORDER BY [GLAccountID]"))
+
+        ' A revised file as a spreadsheet saves it: the account cell with its thousands separator, an empty row between the lines.
+        File.WriteAllLines(sFile, {"Location,GL Account,Nov 26,Dec 26", "Head office,""6,100"",1600,1800.5", ",,,", "Head office,6200,400,420"})
+        Using clsBudgetImport As New DBStructure.clsImport(enumImportGenDestinationType.budgetImport, gtypConnection)
+            Assert.True(clsBudgetImport.LoadInputFile(sFile), gchlHandler.GetMessageHistory())
+            Assert.True(clsBudgetImport.ProcessImportedTable(New LANTAVIAGrid.XtraDBGridView), gchlHandler.GetMessageHistory())
+            Assert.True(clsBudgetImport.SaveImportedTable(False), gchlHandler.GetMessageHistory())
+        End Using
+        Assert.Equal({"1|1|1600", "2|1|1800.5", "1|2|400", "2|2|420"}, ReadLines("SELECT [GLPeriodID], [GLAccountID], [BudgetAmount] FROM [FMS_GL_MonthlyMovement] ORDER BY [GLAccountID], [GLPeriodID]"))
     End Sub
 
     <Fact>
