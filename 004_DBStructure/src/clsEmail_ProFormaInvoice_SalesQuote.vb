@@ -27,7 +27,7 @@ Public Class clsEmail_ProFormaInvoice_SalesQuote
             ' An ID below 1 is treated as no order. It is reported and the method stops before any
             ' template lookup.
             If typSalesOrderQuote.ID < 1 Then
-                typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod().Name, New Exception(typConnection.chlHandler.GetMLMessage("EmailTemplate_41", {typSalesOrderQuote.ID})), MsgBoxStyle.Critical)
+                typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod().Name, New Exception(typConnection.chlHandler.GetMLMessage("EmailTemplate_41", {typEmailLogLine.RefID})), MsgBoxStyle.Critical)
                 Exit Try
             End If
             ' The SalesOrderProformaInvoiceAddUpdate template type is used for quotes as well,
