@@ -40,7 +40,7 @@ Public Class clsEmail_CRM_Notes
 
             ' Get the Email Template
             If typNote.ID < 1 Then
-                typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, New Exception(typConnection.chlHandler.GetMLMessage("EmailTemplate_33", {typNote.ID})), vbCritical)
+                typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, New Exception(typConnection.chlHandler.GetMLMessage("EmailTemplate_33", {typEmailLogLine.RefID})), vbCritical)
                 GoTo Function_CleanUp
             Else
                 typEmailTemplate = clsEmailTemplate.GetEmailTemplate(EnumEmailAndExportType.CRMNote, typNote.ID, typConnection, False, 0)
