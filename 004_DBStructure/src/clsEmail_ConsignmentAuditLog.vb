@@ -174,6 +174,7 @@ Public Class clsEmail_ConsignmentAuditLog
                     .ReportDestination = LANTAVIA.Enums.enumLANTAVIAFormsOutputDestination.eStream
                     .ReportStream = impStream
                     bOK = .Print()
+                    .Dispose()
                 End With
             End If
 
