@@ -118,7 +118,7 @@ Public Class clsEmail_Generic
                 ' An empty template file name stays empty, so GetMailAttachments falls back to the
                 ' file name parameter for the mailing type.
                 .TextField3 = clsEmail_Common.ReplaceHashValues(typEmailTemplate.Filename, hashKeyValues, typConnection)
-                If .TextField3 <> "" AndAlso Not .TextField3.EndsWith(".pdf") Then .TextField3 &= ".pdf"
+                If .TextField3 <> "" AndAlso Not .TextField3.ToUpper.EndsWith(".PDF") Then .TextField3 &= ".pdf"
                 .SendAsOneEmail = typEmailTemplate.SendAsOneEmail
             End With
 
