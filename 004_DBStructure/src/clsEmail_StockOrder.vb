@@ -85,9 +85,9 @@ Public Class clsEmail_StockOrder
                 .GroupStatusID = CLng(clsEmailLogLineStatusVar.GetValue(EnumEmailLogDetailStatus.NEW_val, typConnection, LANTAVIA.Enums.ReturnTypes.ID))
 
                 ' The file name goes through the same merge values as the subject. The ".pdf"
-                ' check is case-sensitive, so a name ending in ".PDF" still gets ".pdf" added.
+                ' check ignores case, so a name ending in ".PDF" gets no second extension.
                 .TextField1 = clsEmail_Common.ReplaceHashValues(typEmailTemplate.Filename, ht, typConnection)
-                If (Not (.TextField1.EndsWith(".pdf"))) Then .TextField1 &= ".pdf"
+                If (Not (.TextField1.ToUpper.EndsWith(".PDF"))) Then .TextField1 &= ".pdf"
 
                 .SendAsOneEmail = typEmailTemplate.SendAsOneEmail
             End With
