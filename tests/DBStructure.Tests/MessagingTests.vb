@@ -360,22 +360,14 @@ Public Class MessagingTests
     <Fact>
     Public Sub RemittanceForm_IsPrintedToAPdfHoldingItsRows()
         With gtypConnection.dbcConnector
-            ' The data wizard's view, and the form screens' rows: the report item, its form (a table
-            ' data source over the view, in the report stand-in's layout) and its format, to a PDF file.
+            ' The data wizard's view over the invoice lines, then the form screens' rows for the remittance form.
             Assert.True(.ExecSQL("CREATE VIEW [_ivRemittanceLines] AS SELECT [ID], [Description], [Amount] FROM [FMS_CreditorInvoiceDist]"))
             For Each sLine As String In {"Linehaul March", "Fuel levy"}
                 Assert.True(.ExecSQL("INSERT INTO [FMS_CreditorInvoiceDist] ([CreditorInvoiceID], [Description], [Amount]) VALUES (1, @Line, 250)", New Hashtable From {{"@Line", sLine}}))
             Next
-            Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [NumField1]) VALUES ('LANTAVIA_FORMS_REPORT_ITEM', 'REMITTANCE', @Item)", New Hashtable From {{"@Item", CInt(enumLANTAVIAFormsReportItem.Fin_CreditorPayment_Remittance)}}))
-            Dim lItemID As Long = .Identity
-            Dim sLayout As String = "<XtraReport><SqlDataSource Name=""Remittance""><Query Name=""Lines""/></SqlDataSource><PageHeaderBand><XRLabel Text=""Remittance advice""/></PageHeaderBand><DetailBand><XRLabel Text=""[Description]""/></DetailBand></XtraReport>"
-            Assert.True(.ExecSQL("INSERT INTO [MELNEREX_Form] ([Name], [Code], [ReportLayout], [DataSourceTypeID], [DataSourceName], [ReportItemID]) VALUES ('Remittance', 'REMITTANCE', @Layout, @SourceType, 'RemittanceLines', @Item)",
-                                 New Hashtable From {{"@Layout", Text.Encoding.UTF8.GetBytes(sLayout)}, {"@SourceType", Scalar("SELECT [ID] FROM [Param] WHERE [Param] = 'MELNEREX_INPUT_DATASOURCE_TYPE' AND [NumField1] = 12")}, {"@Item", lItemID}}))
-            Dim lFormID As Long = .Identity
-            Assert.True(.ExecSQL("INSERT INTO [FormsReportFormat] ([ReportItemID], [UseReportFormatID], [MELNEREXFormID], [DefaultOutputTypeID]) VALUES (@Item, @Format, @Form, @Output)",
-                                 New Hashtable From {{"@Item", lItemID}, {"@Format", Scalar("SELECT [ID] FROM [Param] WHERE [Param] = 'LANTAVIA_FORMS_REPORT_FORMAT' AND [NumField1] = 11")}, {"@Form", lFormID},
-                                                     {"@Output", Scalar("SELECT [ID] FROM [Param] WHERE [Param] = 'LANTAVIA_FORMS_REPORT_DESTINATION' AND [NumField1] = 4")}}))
         End With
+        AddPdfForm(enumLANTAVIAFormsReportItem.Fin_CreditorPayment_Remittance, "REMITTANCE", "Remittance", "RemittanceLines",
+                   "<XtraReport><SqlDataSource Name=""Remittance""><Query Name=""Lines""/></SqlDataSource><PageHeaderBand><XRLabel Text=""Remittance advice""/></PageHeaderBand><DetailBand><XRLabel Text=""[Description]""/></DetailBand></XtraReport>")
         Dim sFile As String = Path.Combine(NewFolder("Forms"), "Remittance.pdf")
 
         Using typForms As New DBStructure.clsLANTAVIAForms(gtypConnection, enumLANTAVIAFormsReportItem.Fin_CreditorPayment_Remittance)
@@ -386,6 +378,45 @@ Public Class MessagingTests
         Assert.Contains("(Remittance advice)", sPdf)
         Assert.Contains("Linehaul March", sPdf)
         Assert.Contains("Fuel levy", sPdf)
+    End Sub
+
+    <Fact>
+    Public Sub QuoteEmail_IsSentWithItsQuoteAsAPdf()
+        Dim lQuoteID As Long
+        With gtypConnection.dbcConnector
+            ' The data wizard's view, and the form screens' rows for the quotation form, to a PDF file.
+            Assert.True(.ExecSQL("CREATE VIEW [_ivQuote] AS SELECT [ID], [OrderNo] FROM [SalesOrder]"))
+            Assert.True(.ExecSQL("INSERT INTO [SalesOrder] ([OrderNo]) VALUES ('Q100')"))
+            lQuoteID = .Identity
+        End With
+        AddPdfForm(enumLANTAVIAFormsReportItem.Quotation, "QUOTE", "Quote", "Quote",
+                   "<XtraReport><SqlDataSource Name=""Quote""><Query Name=""Lines""/></SqlDataSource><DetailBand><XRLabel Text=""[OrderNo]""/></DetailBand></XtraReport>")
+        Dim sFolder As String = NewFolder("Quote") & Path.DirectorySeparatorChar
+
+        ' The mail pass asks the quote's sender for the attachment of a queued quote line.
+        Dim lstAttachments As List(Of Net.Mail.Attachment) = DBStructure.clsEmail_SalesOrderQuote.GetMailAttachment(sFolder, New LANTAVIA.Entities.cls_EmailLogLines With {.RefID = lQuoteID, .TextField3 = "Quote_Q100.pdf"}, gtypConnection)
+        Assert.Equal(1, lstAttachments.Count)
+        Assert.Equal("Quote_Q100.pdf", lstAttachments(0).Name)
+        lstAttachments.ForEach(Sub(a) a.Dispose())
+        Assert.Contains("Q100", File.ReadAllText(sFolder & "Quote_Q100.pdf"))
+    End Sub
+
+    ''' <summary>
+    ''' The form screens' rows for a report item: the item, its form (a table data source over the
+    ''' data wizard's view, in the report stand-in's layout) and its format, to a PDF file.
+    ''' </summary>
+    Private Sub AddPdfForm(eItem As enumLANTAVIAFormsReportItem, sCode As String, sName As String, sDataSourceName As String, sLayout As String)
+        With gtypConnection.dbcConnector
+            Assert.True(.ExecSQL("INSERT INTO [Param] ([Param], [Code], [NumField1]) VALUES ('LANTAVIA_FORMS_REPORT_ITEM', @Code, @Item)", New Hashtable From {{"@Code", sCode}, {"@Item", CInt(eItem)}}))
+            Dim lItemID As Long = .Identity
+            Assert.True(.ExecSQL("INSERT INTO [MELNEREX_Form] ([Name], [Code], [ReportLayout], [DataSourceTypeID], [DataSourceName], [ReportItemID]) VALUES (@Name, @Code, @Layout, @SourceType, @DataSource, @Item)",
+                                 New Hashtable From {{"@Name", sName}, {"@Code", sCode}, {"@Layout", Text.Encoding.UTF8.GetBytes(sLayout)}, {"@DataSource", sDataSourceName},
+                                                     {"@SourceType", Scalar("SELECT [ID] FROM [Param] WHERE [Param] = 'MELNEREX_INPUT_DATASOURCE_TYPE' AND [NumField1] = 12")}, {"@Item", lItemID}}))
+            Dim lFormID As Long = .Identity
+            Assert.True(.ExecSQL("INSERT INTO [FormsReportFormat] ([ReportItemID], [UseReportFormatID], [MELNEREXFormID], [DefaultOutputTypeID]) VALUES (@Item, @Format, @Form, @Output)",
+                                 New Hashtable From {{"@Item", lItemID}, {"@Format", Scalar("SELECT [ID] FROM [Param] WHERE [Param] = 'LANTAVIA_FORMS_REPORT_FORMAT' AND [NumField1] = 11")}, {"@Form", lFormID},
+                                                     {"@Output", Scalar("SELECT [ID] FROM [Param] WHERE [Param] = 'LANTAVIA_FORMS_REPORT_DESTINATION' AND [NumField1] = 4")}}))
+        End With
     End Sub
 
 End Class
