@@ -381,6 +381,13 @@ Public Class MessagingTests
     End Sub
 
     <Fact>
+    Public Sub RemittanceEmail_WhoseFormCannotBePrinted_GetsNoEmptyAttachment()
+        ' No remittance form is set up, so the payment's advice cannot be printed.
+        Dim lstAttachments As List(Of Net.Mail.Attachment) = DBStructure.clsEmail_RemittanceAdvice.GetMailAttachment(New LANTAVIA.Entities.cls_EmailLogLines With {.RefID = 1, .TextField3 = "Remittance.pdf"}, gtypConnection)
+        Assert.Empty(lstAttachments)
+    End Sub
+
+    <Fact>
     Public Sub QuoteEmail_IsSentWithItsQuoteAsAPdf()
         Dim lQuoteID As Long
         With gtypConnection.dbcConnector
