@@ -381,6 +381,22 @@ Public Class MessagingTests
     End Sub
 
     <Fact>
+    Public Sub PodEmail_AttachesTheConsignmentsPhotosThatAreStillOnDisk()
+        Dim sPhotos As String = NewFolder("Photos")
+        File.WriteAllBytes(Path.Combine(sPhotos, "kept.jpg"), {1, 2, 3})
+        Insert("INSERT INTO [ClientPreferences] ([FieldName], [DefaultID]) VALUES ('EMAIL_PHOTOS_WITH_POD', @Yes)", New Hashtable From {{"@Yes", CLng(Scalar("SELECT [ID] FROM [Param] WHERE [Param] = 'YESNO' AND [Code] = 'Yes'"))}})
+        Dim lConsignmentID As Long = Insert("INSERT INTO [TMS_Consignment] ([Consignment_Number], [DebtorID]) VALUES ('CN1', @Debtor)", New Hashtable From {{"@Debtor", _lDebtorID}})
+        ' The first photo's file has since been removed from the disk.
+        For Each sPhoto As String In {"gone.jpg", "kept.jpg"}
+            Insert("INSERT INTO [TMS_ConsignmentPhotos] ([ConsignmentID], [FileName]) VALUES (@Consignment, @File)", New Hashtable From {{"@Consignment", lConsignmentID}, {"@File", Path.Combine(sPhotos, sPhoto)}})
+        Next
+
+        Dim lstAttachments As List(Of Net.Mail.Attachment) = DBStructure.clsEmail_ConsignmentPOD.GetMailAttachment(NewFolder("PodEmail") & Path.DirectorySeparatorChar, New LANTAVIA.Entities.cls_EmailLogLines With {.RefID = lConsignmentID}, gtypConnection)
+        Assert.Equal({"kept.jpg"}, lstAttachments.Select(Function(a) a.Name))
+        lstAttachments.ForEach(Sub(a) a.Dispose())
+    End Sub
+
+    <Fact>
     Public Sub RemittanceEmail_WhoseFormCannotBePrinted_GetsNoEmptyAttachment()
         ' No remittance form is set up, so the payment's advice cannot be printed.
         Dim lstAttachments As List(Of Net.Mail.Attachment) = DBStructure.clsEmail_RemittanceAdvice.GetMailAttachment(New LANTAVIA.Entities.cls_EmailLogLines With {.RefID = 1, .TextField3 = "Remittance.pdf"}, gtypConnection)
