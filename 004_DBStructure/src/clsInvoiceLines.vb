@@ -336,8 +336,8 @@ Public Class clsInvoiceLines
 				Else
 					strSQL += "  " & .InvoiceHeaderID
 				End If
-				strSQL += ", " & .Qty
-				strSQL += ", " & .Amount
+				strSQL += ", " & .Qty.ToString(System.Globalization.CultureInfo.InvariantCulture)
+				strSQL += ", " & .Amount.ToString(System.Globalization.CultureInfo.InvariantCulture)
 				strSQL += ", " & .LineID
 				strSQL += ", " & typConnection.dbcConnector.Str2SQL(.Notes)
 				strSQL += ", " & typConnection.dbcConnector.Str2SQL(.TextField1)
@@ -356,15 +356,15 @@ Public Class clsInvoiceLines
 				strSQL += ", " & typConnection.dbcConnector.Str2SQL(.TextField14)
 				strSQL += ", " & typConnection.dbcConnector.Str2SQL(.TextField15)
 				strSQL += ", " & .NumField1
-				strSQL += ", " & .NumField2
-				strSQL += ", " & .NumField3
-				strSQL += ", " & .NumField4
-				strSQL += ", " & .NumField5
-				strSQL += ", " & .NumField6
-				strSQL += ", " & .NumField7
-				strSQL += ", " & .NumField8
-				strSQL += ", " & .NumField9
-				strSQL += ", " & .NumField10
+				strSQL += ", " & .NumField2.ToString(System.Globalization.CultureInfo.InvariantCulture)
+				strSQL += ", " & .NumField3.ToString(System.Globalization.CultureInfo.InvariantCulture)
+				strSQL += ", " & .NumField4.ToString(System.Globalization.CultureInfo.InvariantCulture)
+				strSQL += ", " & .NumField5.ToString(System.Globalization.CultureInfo.InvariantCulture)
+				strSQL += ", " & .NumField6.ToString(System.Globalization.CultureInfo.InvariantCulture)
+				strSQL += ", " & .NumField7.ToString(System.Globalization.CultureInfo.InvariantCulture)
+				strSQL += ", " & .NumField8.ToString(System.Globalization.CultureInfo.InvariantCulture)
+				strSQL += ", " & .NumField9.ToString(System.Globalization.CultureInfo.InvariantCulture)
+				strSQL += ", " & .NumField10.ToString(System.Globalization.CultureInfo.InvariantCulture)
 				strSQL += ", " & .FlagField1
 				strSQL += ", " & .FlagField2
 				strSQL += ", " & .FlagField3
