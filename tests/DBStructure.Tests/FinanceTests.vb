@@ -63,6 +63,20 @@ Public Class FinanceTests
             Assert.Equal("", dtbHeaders.Rows(0)("BatchNo"))
             Assert.True(IsDBNull(dtbHeaders.Rows(0)("PostedDate")))
         End With
+
+        ' A tax journal dated where no BAS period is set up gets no BAS entries, so it is not posted either.
+        Dim typTaxJournal As New cls_FMS_JournalHeader With {
+            .JournalNo = "TJ1", .JournalDescription = "GST adjustment", .GL_PeriodID = 2,
+            .JournalTypeID = DBStructure.clsParamVar.GetID(gtypConnection, "JOURNAL_TYPE", eJournalType.TaxJournal),
+            .ReviewProcessStatusID = lApprovedID, .Amount = 80D,
+            .JournalDetail = {New cls_FMS_JournalDetail With {.GL_AccountID = 1, .GL_LocationID = 1, .Amount = 80D},
+                              New cls_FMS_JournalDetail With {.GL_AccountID = 2, .GL_LocationID = 1, .Amount = -80D}}}
+        Assert.True(DBStructure.clsJournalFunction.SaveJournal(typTaxJournal, Nothing, False, enumFormOpeningMode.ADD, #12/15/2026#, 0, gtypConnection))
+        dtbJournals.Rows.Clear()
+        dtbJournals.Rows.Add(typTaxJournal.ID, typTaxJournal.JournalNo)
+        Assert.True(DBStructure.clsJournalPosting.PostJournal(dtbJournals, gtypConnection))
+        Assert.True(IsDBNull(Scalar("SELECT [PostedDate] FROM [FMS_JournalHeader] WHERE [ID] = @ID", New Hashtable From {{"@ID", typTaxJournal.ID}})))
+        Assert.Equal({0D}, ReadLines("SELECT [MTDMovementAmount] FROM [FMS_GL_MonthlyMovement]").Select(Function(s) CDec(s)).Distinct())
     End Sub
 
     <Fact>
