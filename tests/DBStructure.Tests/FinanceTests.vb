@@ -148,6 +148,26 @@ Public Class FinanceTests
         dtbInvoices.Rows.Add(typInvoice.ID)
         Assert.True(DBStructure.clsInvoiceUpdate.GenerateInvoiceUpdate(dtbInvoices, New ProgressBar, New Label, gtypConnection, False), gchlHandler.GetMessageHistory())
         Assert.Equal(330D, CDec(Scalar("SELECT [CurrentBalance] FROM [Debtor] WHERE [ID] = @ID", New Hashtable From {{"@ID", lDebtorID}})))
+
+        ' One with cents, saved and saved again under a comma-decimal culture: its amounts still go into the SQL with a point.
+        typInvoice = New cls_FMS_InvoiceHeader With {
+            .Type_InvCred = DBStructure.clsParamVar.GetID(gtypConnection, "INVOICE_RECORD_TYPE", eInvoiceRecordType.Invoice), .DateField1 = #12/6/2026#,
+            .CustID = lDebtorID, .CustCode = "C200", .CustName = "Harbour Traders", .SubTotal = 12.5D, .TotalTax = 1.25D, .TotalAmount = 13.75D,
+            .InvoiceLines = {New cls_FMS_InvoiceLines With {.LineID = 1, .Qty = 2.5, .Amount = 12.5, .NumField2 = 12.5, .NumField3 = 1.25, .TextField1 = "Pallet storage"}},
+            .InvoiceDistributions = {New cls_FMS_InvoiceDistribution With {.GL_AccountID = 1, .GL_LocationID = 1, .Amount = 12.5, .Description = "Storage"}}}
+        Dim culSaved As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.True(DBStructure.clsInvoice.SaveInvoice(typInvoice, gtypConnection), gchlHandler.GetMessageHistory())
+            typInvoice.TotalTax = 1.3D
+            typInvoice.TotalAmount = 13.8D
+            Assert.True(DBStructure.clsInvoice.SaveInvoice(typInvoice, gtypConnection), gchlHandler.GetMessageHistory())
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culSaved
+        End Try
+        Assert.Equal({"12.5|1.3|13.8"}, ReadLines("SELECT [SubTotal], [TotalTax], [TotalAmount] FROM [FMS_InvoiceHeader] WHERE [ID] = @ID", , New Hashtable From {{"@ID", typInvoice.ID}}))
+        Assert.Equal({"2.5|12.5|12.5|1.25"}, ReadLines("SELECT [Qty], [Amount], [NumField2], [NumField3] FROM [FMS_InvoiceLines] WHERE [InvoiceHeaderID] = @ID", , New Hashtable From {{"@ID", typInvoice.ID}}))
+        Assert.Equal({"12.5"}, ReadLines("SELECT [Amount] FROM [FMS_InvoiceDistribution] WHERE [InvoiceHeaderID] = @ID", , New Hashtable From {{"@ID", typInvoice.ID}}))
     End Sub
 
     <Fact>
