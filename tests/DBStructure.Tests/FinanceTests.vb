@@ -197,6 +197,22 @@ Public Class FinanceTests
             Assert.Equal(0, .GetDataSet("SELECT [ID] FROM [FMS_PreInvoiceHeader]").Tables(0).Rows.Count)
         End With
         Assert.Equal("IR000001|1", DBStructure.clsInvoiceRun.GetFMS_InvoiceRun(lRunID, gtypConnection).RunNo & "|" & CInt(DBStructure.clsInvoiceRun.GetFMS_InvoiceRun(lRunID, gtypConnection).Invoiced))
+
+        ' A second run after the auto update is set (and its cached value reset, as the preferences
+        ' screen does): its invoice is also posted to the debtor.
+        With gtypConnection.dbcConnector
+            Assert.True(.ExecSQL("INSERT INTO [ClientPreferences] ([FieldName], [DefaultID]) SELECT 'AUTO_UPDATE', [ID] FROM [Param] WHERE [Param] = 'YESNO' AND [Code] = 'Yes'"))
+            Assert.True(DBStructure.clsClientPreferences.ResetPref(gtypConnection, "AUTO_UPDATE"))
+            Assert.True(DBStructure.clsInvoiceRun.InsertFMS_InvoiceRun(typRun, gtypConnection, "(" & DBStructure.clsCommonFunctions.GenerateNumber(DBStructure.clsAutoNumber.InvoiceRun, gtypConnection) & ")"), gchlHandler.GetMessageHistory())
+            lRunID = .Identity
+            Assert.True(.ExecSQL("INSERT INTO [FMS_PreInvoiceHeader] ([InvoiceRunID], [CustID], [CustCode], [CustName], [Type_InvCred], [SubTotal], [TotalTax], [TotalAmount]) VALUES (@RunID, @DebtorID, 'C300', 'Inland Storage', @TypeID, 20, 2, 22)",
+                                 New Hashtable From {{"@RunID", lRunID}, {"@DebtorID", lDebtorID}, {"@TypeID", DBStructure.clsParamVar.GetID(gtypConnection, "INVOICE_RECORD_TYPE", eInvoiceRecordType.Invoice)}}))
+            lstInfo = New List(Of cls_InvoiceInfo) From {New cls_InvoiceInfo With {.ID = gtypConnection.dbcConnector.Identity}}
+            Assert.True(.ExecSQL("INSERT INTO [FMS_PreInvoiceLines] ([PreInvoiceHeaderID], [LineID], [Qty], [Amount], [Notes]) VALUES (@HeaderID, 1, 1, 22, 'Freight')", New Hashtable From {{"@HeaderID", lstInfo(0).ID}}))
+        End With
+        Assert.True(DBStructure.clsInvoice.CreateInvoice(lRunID, #12/20/2026#, lstInfo.ToArray, New ProgressBar, New Label, gtypConnection), gchlHandler.GetMessageHistory())
+        Assert.Equal({"00000003|1"}, ReadLines("SELECT [InvoiceNo], [InvoiceUpdated] FROM [FMS_InvoiceHeader] WHERE [InvoiceRunID] = @RunID", , New Hashtable From {{"@RunID", lRunID}}))
+        Assert.Equal(22D, CDec(Scalar("SELECT [CurrentBalance] FROM [Debtor] WHERE [ID] = @ID", New Hashtable From {{"@ID", lDebtorID}})))
     End Sub
 
     <Fact>
