@@ -194,6 +194,17 @@ Public Class StandInFormsTests
         Assert.True(gtypConnection.dbcConnector.ExecSQL(DBStructure.clsJournalDetail.GetSQL_SaveJournalDetailFromDistribution(lHeaderID, gtypConnection)), "" & gtypConnection.dbcConnector.GetErrorException?.Message)
         Dim dtsLines As DataSet = gtypConnection.dbcConnector.GetDataSet("SELECT [JD].[JournalLineNo], [JD].[GL_AccountID], [JD].[Amount], (SELECT COUNT(*) FROM [FMS_DistributionDetail] AS [DD] WHERE [DD].[JournalLineID] = [JD].[ID]) FROM [FMS_JournalDetail] AS [JD] ORDER BY [JD].[GL_AccountID]")
         Assert.Equal({"1 11 7 2", "2 12 -7 1"}, dtsLines.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(o) CDec(o)))))
+
+        ' Another journal, its two amounts on account 11 in two currencies: a line each, and each
+        ' distribution row is linked to the line of its own currency.
+        lHeaderID = Insert("INSERT INTO [FMS_JournalHeader] ([JournalDescription]) VALUES ('Revaluation')", Nothing)
+        For Each oRow As Object() In {New Object() {5, 0, 1}, New Object() {3, 2, 1.5}}
+            Insert("INSERT INTO [FMS_DistributionDetail] ([JournalHeaderID], [GL_AccountID], [GL_LocationID], [Amount], [CurrencyID], [ExchangeRate]) VALUES (@Header, 11, 1, @Amount, @CurrencyID, @Rate)",
+                   New Hashtable From {{"@Header", lHeaderID}, {"@Amount", oRow(0)}, {"@CurrencyID", oRow(1)}, {"@Rate", oRow(2)}})
+        Next
+        Assert.True(gtypConnection.dbcConnector.ExecSQL(DBStructure.clsJournalDetail.GetSQL_SaveJournalDetailFromDistribution(lHeaderID, gtypConnection)), "" & gtypConnection.dbcConnector.GetErrorException?.Message)
+        dtsLines = gtypConnection.dbcConnector.GetDataSet("SELECT [JD].[CurrencyID], [JD].[Amount], (SELECT COUNT(*) FROM [FMS_DistributionDetail] AS [DD] WHERE [DD].[JournalLineID] = [JD].[ID] AND [DD].[CurrencyID] = [JD].[CurrencyID]) FROM [FMS_JournalDetail] AS [JD] WHERE [JD].[JournalHeaderID] = " & lHeaderID & " ORDER BY [JD].[CurrencyID]")
+        Assert.Equal({"0 5 1", "2 3 1"}, dtsLines.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray.Select(Function(o) CDec(o)))))
     End Sub
 
     <Fact>
