@@ -34,7 +34,12 @@ Public Class clsBankReconciliation
                     If bResult Then bResult = .ExecTransaction(sSQL)
                     If bResult Then typBankReconciliation.ID = .Identity()
                 Else
-                    If bResult Then bResult = .ExecTransaction(clsFMS_BankReconciliation.GetSQL_Update_FMS_BankReconciliation(typBankReconciliation, typConnection) & vbNewLine &
+                    Dim sSQL As String = clsFMS_BankReconciliation.GetSQL_Update_FMS_BankReconciliation(typBankReconciliation, typConnection)
+                    If bResult And sSQL = "" Then
+                        .RollbackTransaction()
+                        Return False
+                    End If
+                    If bResult Then bResult = .ExecTransaction(sSQL & vbNewLine &
                                                                clsFMS_BankReconciliation_Detail.GetSQL_Delete_FMS_BankReconciliation_Detail(typBankReconciliation.ID, typConnection))
                 End If
                 For Each typDetail As cls_FMS_BankReconciliation_Detail In typDetails
