@@ -324,6 +324,28 @@ Public Class FinanceTests
         Assert.False(DBStructure.clsBankReconciliation.SaveBankReconciliation(New cls_FMS_BankReconciliation With {.StatementDate = #12/31/2026#, .BankAccountID = 1}, {typLines(0)}, gtypConnection))
         Assert.Equal("GetSQL_Insert_FMS_BankReconciliation: [StatementNo] cannot be empty.", gchlHandler.GetMessageHistory().Trim)
         Assert.Equal({"1|2"}, ReadLines("SELECT [BankReconciliationID], [ReferenceID] FROM [FMS_BankReconciliation_Detail] ORDER BY [ID]"))
+
+        ' Saved again with its statement number cleared: refused with that one message, the reconciliation and its lines as they were.
+        typBankRec.StatementNo = ""
+        typBankRec.ClosingBalance = 1200
+        Assert.False(DBStructure.clsBankReconciliation.SaveBankReconciliation(typBankRec, {typLines(0)}, gtypConnection))
+        Assert.Equal("GetSQL_Update_FMS_BankReconciliation: [StatementNo] cannot be empty.", gchlHandler.GetMessageHistory().Trim)
+        Assert.Equal({"1|2"}, ReadLines("SELECT [BankReconciliationID], [ReferenceID] FROM [FMS_BankReconciliation_Detail] ORDER BY [ID]"))
+        Assert.Equal("ST-12|1055", ReadLines("SELECT [StatementNo], [ClosingBalance] FROM [FMS_BankReconciliation]").Single())
+
+        ' One with cents, entered and saved again under a comma-decimal culture: its amounts still go into the SQL with a point.
+        Dim typCents As New cls_FMS_BankReconciliation With {.StatementNo = "ST-13", .StatementDate = #1/31/2027#, .OpeningDate = #1/1/2027#, .OpeningBalance = 1055.5, .ClosingBalance = 1100.25,
+                                                             .BankAccountID = 1, .GLAccountID = 1, .BankDeposits = 44.75, .StatusID = DBStructure.clsBankRecVariables.BankRecStatusID_Entered}
+        Dim culSaved As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.True(DBStructure.clsBankReconciliation.SaveBankReconciliation(typCents, {}, gtypConnection), gchlHandler.GetMessageHistory())
+            typCents.ClosingBalance = 1090.75
+            Assert.True(DBStructure.clsBankReconciliation.SaveBankReconciliation(typCents, {}, gtypConnection), gchlHandler.GetMessageHistory())
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culSaved
+        End Try
+        Assert.Equal("ST-13|1055.5|1090.75|44.75", ReadLines("SELECT [StatementNo], [OpeningBalance], [ClosingBalance], [BankDeposits] FROM [FMS_BankReconciliation] WHERE [ID] = @ID", "|", New Hashtable From {{"@ID", typCents.ID}}).Single())
     End Sub
 
     <Fact>
