@@ -294,6 +294,19 @@ Public Class ManufacturingTests
             Dim dtvCosts As DataView = DBStructure.clsFormulaCost.GetFormulaCosts(lFormula, gtypConnection)
             Assert.Equal({"LABOUR 12.5 0", "FREIGHT 3.25 1"}, dtvCosts.Cast(Of DataRowView).Select(Function(r) r("CostCode").ToString & " " & CDbl(r("CostValue")).ToString(Globalization.CultureInfo.InvariantCulture) & " " & r("IsFreight").ToString))
             Assert.Equal({12.5, 3.25}, DBStructure.clsFormula.GetVALLATRO_Formula(lFormula, gtypConnection, False, True).FormulaCosts.Select(Function(c) c.CostValue))
+
+            ' Saved again under a comma-decimal culture: the costs still go into the SQL with a point.
+            typFormula.FormulaCosts(0).CostValue = 12.75
+            Dim culSaved As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+            Try
+                Assert.True(.BeginTransaction())
+                Assert.True(DBStructure.clsFormulaCost.SaveFormulaCosts(typFormula, gtypConnection))
+                Assert.True(.CommitTransaction())
+            Finally
+                Threading.Thread.CurrentThread.CurrentCulture = culSaved
+            End Try
+            Assert.Equal({12.75, 3.25}, DBStructure.clsFormula.GetVALLATRO_Formula(lFormula, gtypConnection, False, True).FormulaCosts.Select(Function(c) c.CostValue))
         End With
     End Sub
 
