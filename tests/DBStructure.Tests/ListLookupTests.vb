@@ -88,13 +88,17 @@ Public Class ListLookupTests
         StartWithNewDatabase("ListLookupGS1Test")
         ' The GS1 prefixes a user sets up: the prefix (Code), its number (NumField4), its data type
         ' (NumField2), length (NumField3), field (NumField5) and whether the length is fixed (NumField6).
-        For Each typPrefix In {("01", enumDataType.String, 14, eLANTAVIAField.ProductCode, 1), ("17", enumDataType.Date, 6, eLANTAVIAField.UseByDate, 0), ("10", enumDataType.String, 0, eLANTAVIAField.SerialBatch, 0)}
+        For Each typPrefix In {("01", enumDataType.String, 14, eLANTAVIAField.ProductCode, 1), ("17", enumDataType.Date, 6, eLANTAVIAField.UseByDate, 0), ("10", enumDataType.String, 0, eLANTAVIAField.SerialBatch, 0), ("02", enumDataType.Number, 14, eLANTAVIAField.ProductBarcode, 0)}
             Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [Param] ([Param], [Code], [NumField2], [NumField3], [NumField4], [NumField5], [NumField6]) VALUES ('GS1_PREFIX', @Code, @Type, @Length, @Code, @Field, @Fixed)",
                 New Hashtable From {{"@Code", typPrefix.Item1}, {"@Type", clsParamVar.GetID(gtypConnection, "DATA_TYPE", typPrefix.Item2)}, {"@Length", typPrefix.Item3},
                                     {"@Field", clsParamVar.GetID(gtypConnection, "LANTAVIA_FIELD", typPrefix.Item4)}, {"@Fixed", typPrefix.Item5}}))
         Next
         Dim typBarcode As cls_GS1Barcode = clsGS1Barcode.GetBarcodeParts("0100012345678905" & "17261231" & "10LOT7", gtypConnection)
         Assert.Equal("00012345678905|2026-12-31|LOT7", typBarcode.ProductCode & "|" & typBarcode.UseByDate.Value.ToString("yyyy-MM-dd") & "|" & typBarcode.SerialBatch)
+
+        ' The number of the contained items, then a batch that the separator ends before the next field.
+        typBarcode = clsGS1Barcode.GetBarcodeParts("0210012345678902" & "10LOT8" & ChrW(27) & "17270630", gtypConnection)
+        Assert.Equal("10012345678902|LOT8|2027-06-30", String.Format("{0}|{1}|{2:yyyy-MM-dd}", typBarcode.ProductBarcode, typBarcode.SerialBatch, typBarcode.UseByDate))
     End Sub
 
     <Fact>
