@@ -352,4 +352,27 @@ Public Class ManufacturingTests
         Assert.Equal({3.75D, 0.75D}, {CDec(drwPart(0)), CDec(drwPart(1))})
     End Sub
 
+    <Fact>
+    Public Sub JobOperation_SavedAndUpdated_UnderACommaDecimalCulture_KeepsItsFractionalHours()
+        Dim objOperations As New DBStructure.clsMFGJobOperation(gtypConnection)
+        Dim culSaved As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            With gtypConnection.dbcConnector
+                Dim lAssembly As Long = Insert("INSERT INTO [MFG_WorkCentre] ([Code], [Description]) VALUES ('ASSY', 'Assembly')")
+                Dim typOperation As New cls_MFG_JobOperation With {.JobID = 7, .OperationNo = 10, .WorkCentreID = lAssembly, .OperationDesc = "Fit seat", .Quantity = 2.5, .SetupHours = 0.5, .ActualHours = 1.25D}
+                Assert.True(.ExecSQL(objOperations.GetSQL_Insert_MFG_JobOperation(typOperation)), "" & .GetErrorException?.Message)
+                typOperation.ID = .Identity
+                ' The job screen's later entry of the fabrication and actual hours.
+                typOperation.FabricationHours = 1.75
+                typOperation.ActualHours = 3.5D
+                Assert.True(.ExecSQL(objOperations.GetSQL_Update_MFG_JobOperation(typOperation)), "" & .GetErrorException?.Message)
+                Dim typRead As cls_MFG_JobOperation = objOperations.Populate_MFG_JobOperation(objOperations.GetMFGJobOperationLines(7))
+                Assert.Equal({2.5, 0.5, 1.75, 3.5}, {typRead.Quantity, typRead.SetupHours, typRead.FabricationHours, CDbl(typRead.ActualHours)})
+            End With
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culSaved
+        End Try
+    End Sub
+
 End Class
