@@ -375,4 +375,30 @@ Public Class ManufacturingTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub JobPartsUsed_NotPicked_AreTakenFromTheFirstBinAndThenTheNext()
+        With gtypConnection.dbcConnector
+            Dim lLeg As Long = AddProduct("LEG", False)
+            Dim lWarehouse As Long = Insert("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES ('WH1', 'WH1')")
+            Dim lBins As Long() = {"A-01", "B-01", "WIP"}.Select(Function(sBin) Insert("INSERT INTO [WMS_BinLocation] ([Code], [Description], [WarehouseID]) VALUES (@Code, @Code, @WarehouseID)",
+                                                                                     New Hashtable From {{"@Code", sBin}, {"@WarehouseID", lWarehouse}})).ToArray
+            Assert.True(.ExecSQL("UPDATE [WMS_Warehouse] SET [WIPBinLocationID] = @WIP WHERE [ID] = @ID", New Hashtable From {{"@WIP", lBins(2)}, {"@ID", lWarehouse}}))
+            ' Manufacturing's stock is kept under principal -1: 6 legs in each of the first two bins.
+            Assert.True(DBStructure.clsProductWarehouse.InsertWMS_ProdWH(gtypConnection, New cls_WMS_ProdWH With {.ProductID = lLeg, .WarehouseID = lWarehouse, .PrincipalID = -1, .Active = LANTAVIA.Enums.YesNoType.Yes}))
+            For Each lBin As Long In {lBins(0), lBins(1)}
+                Assert.True(DBStructure.clsStockAdjustment.SaveStockAdjustment({New cls_WMS_StockTransaction With {
+                    .PrincipalID = -1, .WarehouseID = lWarehouse, .ProductID = lLeg, .BinLocationID = lBin, .Qty = 6, .TransactionQty = 6,
+                    .TransactionType = StockTransType.STOCKADJUST, .TransactionDate = Now, .DocumentDate = Today, .UserID = gchlHandler.UserID, .Reference = "Count"}}, gtypConnection))
+            Next
+
+            ' A completion that used 10 legs of which none were picked: 6 come out of the first bin, 4 out of the next, all 10 into the WIP bin.
+            Dim typJob As New cls_MFG_Job With {.ID = 1, .WarehouseID = lWarehouse, .Quantity = 1}
+            typJob.CompletionPartsUsed.Add(New cls_MFG_JobPartsUsed With {.ProductID = lLeg, .UsedQty = 10})
+            Assert.True(.BeginTransaction())
+            Assert.True(New DBStructure.clsMFGJobPartsUsed(gtypConnection).SaveJobPartsUsed(typJob, False, False, gtypConnection), gchlHandler.GetMessageHistory())
+            Assert.True(.CommitTransaction())
+            Assert.Equal({0D, 2D, 10D}, lBins.Select(Function(lBin) CDec(Scalar("SELECT SUM([SOHQty]) FROM [WMS_ProdWHBatchBin] WHERE [BinLocationID] = @Bin", New Hashtable From {{"@Bin", lBin}}))))
+        End With
+    End Sub
+
 End Class
