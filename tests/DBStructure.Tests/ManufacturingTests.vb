@@ -401,4 +401,20 @@ Public Class ManufacturingTests
         End With
     End Sub
 
+    <Fact>
+    Public Sub JobCompletion_UsesWhatItNeeds_FromTwoPickedBatches()
+        Dim lChair As Long = AddProduct("CHAIR", True)
+        Dim lLeg As Long = AddProduct("LEG", False)
+        ' 10 legs picked for the job in each of two batches.
+        For Each sBatch As String In {"B1", "B2"}
+            Insert("INSERT INTO [MFG_JobPartsUsed] ([JobID], [ProductID], [SerialBatch], [PickedQty], [UsedQty]) VALUES (1, @ProductID, @Batch, 10, 0)", New Hashtable From {{"@ProductID", lLeg}, {"@Batch", sBatch}})
+        Next
+
+        ' Completing one chair that takes 5 legs uses 5 of the first batch and none of the second.
+        Dim typJob As New cls_MFG_Job With {.ID = 1, .ProductID = lChair, .Quantity = 1, .ScrapLines = {},
+            .Processes = {NewProcess(1, 0, lChair, 1), New cls_MFG_BOMProcess With {.ID = 2, .ParentID = 1, .ProductID = lLeg, .Quantity = 5, .SOHQuantity = 5}}}
+        Assert.True(New DBStructure.clsMFGJob(gtypConnection).PopulatePartsUsed(1, typJob, New DBStructure.clsMFGJobVariance(gtypConnection).InitAllocationDataset(), gtypConnection), gchlHandler.GetMessageHistory())
+        Assert.Equal({"B1 5"}, typJob.CompletionPartsUsed.Select(Function(p) p.SerialBatch & " " & p.UsedQty.ToString(Globalization.CultureInfo.InvariantCulture)))
+    End Sub
+
 End Class
