@@ -234,6 +234,15 @@ Public Class ManufacturingTests
     End Sub
 
     <Fact>
+    Public Sub ProductionSchedule_OfAllLines_SchedulesTheLineWithACalendar_AndPassesOverOneWithout()
+        Dim lIDs() As Long = AddProductionLine(New Date(2026, 3, 2), 5)
+        ' A second line, after the first in code order, whose production year is not set up yet.
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description]) VALUES ('MFG_PRODUCTION_LINE', 'LINE2', 'Line 2')"))
+        Assert.True(New DBStructure.clsMFG_ProductionSchedule().Generate_ProductionSchedule(gtypConnection, 0, New Date(2026, 3, 2)))
+        Assert.Equal({lIDs(0), lIDs(0), lIDs(0), lIDs(0)}, gtypConnection.dbcConnector.GetDataSet("SELECT [ProductionLineID] FROM [MFG_ProductionSchedule] ORDER BY [ID]").Tables(0).Rows.Cast(Of DataRow).Select(Function(r) CLng(r(0))))
+    End Sub
+
+    <Fact>
     Public Sub Job_OfABillOfMaterials_SavesItsPartsAndOperations_WithAJobForItsMadeSubAssembly()
         With gtypConnection.dbcConnector
             Assert.True(.ExecSQL("INSERT INTO [MFG_WorkCentre] ([Code], [Description]) VALUES ('ASSY', 'Assembly')"))
