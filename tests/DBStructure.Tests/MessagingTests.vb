@@ -378,6 +378,22 @@ Public Class MessagingTests
         Assert.Contains("(Remittance advice)", sPdf)
         Assert.Contains("Linehaul March", sPdf)
         Assert.Contains("Fuel levy", sPdf)
+
+        ' A second form over the same rows, set as the form's next form: its pages follow in the PDF.
+        With gtypConnection.dbcConnector
+            Dim sNextLayout As String = "<XtraReport><SqlDataSource Name=""Remittance""><Query Name=""Lines""/></SqlDataSource><PageHeaderBand><XRLabel Text=""Payment details""/></PageHeaderBand><DetailBand><XRLabel Text=""[Description]""/></DetailBand></XtraReport>"
+            Assert.True(.ExecSQL("INSERT INTO [MELNEREX_Form] ([Name], [Code], [ReportLayout], [DataSourceTypeID], [DataSourceName], [ReportItemID]) SELECT 'Payment details', 'DETAILS', @Layout, [DataSourceTypeID], [DataSourceName], [ReportItemID] FROM [MELNEREX_Form] WHERE [Code] = 'REMITTANCE'",
+                                 New Hashtable From {{"@Layout", Text.Encoding.UTF8.GetBytes(sNextLayout)}}))
+            Assert.True(.ExecSQL("UPDATE [MELNEREX_Form] SET [NextFormID] = (SELECT [ID] FROM [MELNEREX_Form] WHERE [Code] = 'DETAILS') WHERE [Code] = 'REMITTANCE'"))
+        End With
+        sFile = Path.Combine(NewFolder("Forms"), "Remittance.pdf")
+        Using typForms As New DBStructure.clsLANTAVIAForms(gtypConnection, enumLANTAVIAFormsReportItem.Fin_CreditorPayment_Remittance)
+            typForms.ReportFilename = sFile
+            Assert.True(typForms.Print(), gchlHandler.GetMessageHistory())
+        End Using
+        sPdf = File.ReadAllText(sFile)
+        Assert.Contains("(Remittance advice)", sPdf)
+        Assert.Contains("(Payment details)", sPdf)
     End Sub
 
     <Fact>
