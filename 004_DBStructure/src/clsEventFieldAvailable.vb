@@ -352,7 +352,6 @@ Public Class clsEventFieldAvailable
 	Public Shared Sub UpdateAvailableFieldsFromGridConfigData(ByVal lEventTypeID As Long, _
 	 ByVal typConnection As IConnectionVars)
 		Dim bOK As Boolean = True
-		Dim bTransactionBegun As Boolean = False
 
 		Try
 			' The event is used only to carry the event type into GetNotificationDataForEvent; it
@@ -403,7 +402,6 @@ Public Class clsEventFieldAvailable
 			' All inserts and deletes run in this one transaction. Each call passes True, so none
 			' of them commits on its own.
 			typConnection.dbcConnector.BeginTransaction()
-			bTransactionBegun = True
 			For Each x In lstAvailables
 				If x._Inserted Then
 					' After the first failure, the later inserts and deletes are skipped and the
@@ -428,7 +426,7 @@ Public Class clsEventFieldAvailable
 			End If
 			
 		Catch ex As Exception
-			If bTransactionBegun Then typConnection.dbcConnector.RollbackTransaction()
+			If typConnection.dbcConnector.IsInTransaction Then typConnection.dbcConnector.RollbackTransaction()
 			typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
 		End Try
 	End Sub

@@ -132,55 +132,50 @@ Public Class clsExportClass
             End If
             objObjectStream.WriteLine(strHeader)
             'write datalines
-            If dtaView Is Nothing Then
-                System.Windows.Forms.MessageBox.Show("Grid datasource is not a supported one for exporting.")
-                Exit Sub
-            Else
-                For Each drwRow In dtaView
-                    strLine = ""
-                    For Each clmColumn As DevExpress.XtraGrid.Columns.GridColumn In CType(dgrGrid.MainView, XtraDBGridView).Columns
-                        If clmColumn.Visible Then
-                            If Not dtaView.Table.Columns(clmColumn.FieldName) Is Nothing Then
-                                ' The output format depends on the runtime type of each cell
-                                ' value.
-                                Select Case drwRow.Item(clmColumn.FieldName).GetType.Name
-                                    Case "String"
-                                        strTempData = CStr(drwRow.Item(clmColumn.FieldName))
-                                        ' Embedded quotes are doubled, so 5" pipe becomes "5""
-                                        ' pipe".
-                                        strTempData = strTempData.Replace("""", """""")
-                                        strLine &= """" & strTempData & """"
-                                    Case "DateTime"
-                                        If Not clmColumn.DisplayFormat Is Nothing AndAlso clmColumn.DisplayFormat.FormatString <> "" Then
-                                            Dim datTmp As Date = DirectCast(drwRow.Item(clmColumn.FieldName), Date)
-                                            strLine &= datTmp.ToString(clmColumn.DisplayFormat.FormatString)
-                                        Else
-                                            strLine &= drwRow.Item(clmColumn.FieldName)
-                                        End If
-                                    Case "DBNull"
-                                        ' A null becomes a single space, so the line still has a
-                                        ' field in that position.
-                                        strLine &= " "
-                                    Case Else
-                                        If Not clmColumn.DisplayFormat Is Nothing AndAlso clmColumn.DisplayFormat.FormatString <> "" Then
-                                            ' The value is converted to a Decimal so the column's
-                                            ' numeric format string can be applied.
-                                            Dim decTmp As Decimal = gcmlFunction.GetValue(drwRow.Item(clmColumn.FieldName).ToString, 6)
-                                            strLine &= decTmp.ToString(clmColumn.DisplayFormat.FormatString)
-                                        Else
-                                            strLine &= drwRow.Item(clmColumn.FieldName)
-                                        End If
-                                End Select
-                                strLine &= vbTab
-                            End If
+            For Each drwRow In dtaView
+                strLine = ""
+                For Each clmColumn As DevExpress.XtraGrid.Columns.GridColumn In CType(dgrGrid.MainView, XtraDBGridView).Columns
+                    If clmColumn.Visible Then
+                        If Not dtaView.Table.Columns(clmColumn.FieldName) Is Nothing Then
+                            ' The output format depends on the runtime type of each cell
+                            ' value.
+                            Select Case drwRow.Item(clmColumn.FieldName).GetType.Name
+                                Case "String"
+                                    strTempData = CStr(drwRow.Item(clmColumn.FieldName))
+                                    ' Embedded quotes are doubled, so 5" pipe becomes "5""
+                                    ' pipe".
+                                    strTempData = strTempData.Replace("""", """""")
+                                    strLine &= """" & strTempData & """"
+                                Case "DateTime"
+                                    If Not clmColumn.DisplayFormat Is Nothing AndAlso clmColumn.DisplayFormat.FormatString <> "" Then
+                                        Dim datTmp As Date = DirectCast(drwRow.Item(clmColumn.FieldName), Date)
+                                        strLine &= datTmp.ToString(clmColumn.DisplayFormat.FormatString)
+                                    Else
+                                        strLine &= drwRow.Item(clmColumn.FieldName)
+                                    End If
+                                Case "DBNull"
+                                    ' A null becomes a single space, so the line still has a
+                                    ' field in that position.
+                                    strLine &= " "
+                                Case Else
+                                    If Not clmColumn.DisplayFormat Is Nothing AndAlso clmColumn.DisplayFormat.FormatString <> "" Then
+                                        ' The value is converted to a Decimal so the column's
+                                        ' numeric format string can be applied.
+                                        Dim decTmp As Decimal = gcmlFunction.GetValue(drwRow.Item(clmColumn.FieldName).ToString, 6)
+                                        strLine &= decTmp.ToString(clmColumn.DisplayFormat.FormatString)
+                                    Else
+                                        strLine &= drwRow.Item(clmColumn.FieldName)
+                                    End If
+                            End Select
+                            strLine &= vbTab
                         End If
-                    Next clmColumn
-                    If strLine.EndsWith(vbTab) Then
-                        strLine = strLine.Substring(0, strLine.Length - 1)
                     End If
-                    objObjectStream.WriteLine(strLine)
-                Next drwRow
-            End If
+                Next clmColumn
+                If strLine.EndsWith(vbTab) Then
+                    strLine = strLine.Substring(0, strLine.Length - 1)
+                End If
+                objObjectStream.WriteLine(strLine)
+            Next drwRow
 
             objObjectStream.Close()
             objObjectStream = Nothing

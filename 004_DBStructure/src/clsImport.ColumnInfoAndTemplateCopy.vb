@@ -314,7 +314,6 @@ Partial Public Class clsImport
     ''' </remarks>
     Public Function CopyToNewTemplate(sNewTemplateCode As String) As Boolean
         Dim bRetVal As Boolean = False
-        Dim bInTransaction As Boolean = False
         Try
             ' An unset TemplateID means there is nothing to copy. The function returns False
             ' before any database work.
@@ -345,7 +344,6 @@ Partial Public Class clsImport
             If bRetVal = False Then
                 Exit Try
             End If
-            bInTransaction = True
             ' Val turns an empty or non-numeric lookup into 0. The old name row's Numfield1 is
             ' carried over to the new name row.
             Dim lOldTemplateNameID As Long = Val(clsParamVar.GetValue(_typConnection, "IMPORT_TEMPLATE_NAMES", ReturnTypes.ID, Me.TemplateID, ReturnTypes.NumField1, False, False).ToString)
@@ -470,7 +468,6 @@ Partial Public Class clsImport
                 If bRetVal = True And sSQL <> "" Then bRetVal = _typConnection.dbcConnector.ExecSQL(sSQL)
             End If
 
-            bInTransaction = False
             If bRetVal = False Then
                 _typConnection.chlHandler.Err_Handler(Reflection.MethodInfo.GetCurrentMethod.Name, _typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 _typConnection.dbcConnector.ClearErrorException()
@@ -483,7 +480,7 @@ Partial Public Class clsImport
             Exit Try
         Catch ex As Exception
             _typConnection.chlHandler.Err_Handler(Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
-            If bInTransaction = True Then
+            If _typConnection.dbcConnector.IsInTransaction Then
                 _typConnection.dbcConnector.RollbackTransaction()
                 bRetVal = False
             End If

@@ -444,7 +444,6 @@ Partial Public Class clsMFGJob
         '  and the gui could pick up SCHEDULE lines that the user highlights and issue complete jobs for those
         Dim sReturn As String = ""
         Dim rsDS As DataSet
-        Dim bTxnOpen As Boolean = False
         Try
             Dim sSQL As String = ""
             Dim sJobIDs As String = ""
@@ -489,7 +488,6 @@ Partial Public Class clsMFGJob
             clsCommonFunctions.DebugWriteline("clsMFGJob(3209) start update for main job " & lJobID & " " & Format(Date.Now, "hh:mm:ss"))
             If bWithinTxn = False Then
                 _typConnection.dbcConnector.BeginTransaction()
-                bTxnOpen = True
             End If
 
             sSQL = "UPDATE MFG_Job SET "
@@ -515,7 +513,6 @@ Partial Public Class clsMFGJob
             End If
             If bWithinTxn = False Then
                 _typConnection.dbcConnector.CommitTransaction()
-                bTxnOpen = False
             End If
 
             clsCommonFunctions.DebugWriteline("clsMFGJob(3229) update completed " & lJobID & " " & Format(Date.Now, "hh:mm:ss"))
@@ -524,7 +521,7 @@ Partial Public Class clsMFGJob
 
         Catch ex As Exception
             _chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
-            If bTxnOpen Then
+            If Not bWithinTxn AndAlso _typConnection.dbcConnector.IsInTransaction Then
                 _typConnection.dbcConnector.RollbackTransaction()
             End If
             sReturn = ex.Message
