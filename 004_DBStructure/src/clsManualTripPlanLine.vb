@@ -206,9 +206,9 @@ Public Class clsManualTripPlanLine
 				sSQL &= ", " & typConnection.dbcConnector.Str2SQL(.LocationStart)
 				sSQL &= ", " & typConnection.dbcConnector.Str2SQL(.LocationEnd)
 				sSQL &= ", " & .ActivityID
-				sSQL &= ", " & .Km
-				sSQL &= ", " & .TravelTime
-				sSQL &= ", " & .ActivityTime
+				sSQL &= ", " & .Km.ToString(System.Globalization.CultureInfo.InvariantCulture)
+				sSQL &= ", " & .TravelTime.ToString(System.Globalization.CultureInfo.InvariantCulture)
+				sSQL &= ", " & .ActivityTime.ToString(System.Globalization.CultureInfo.InvariantCulture)
 				sSQL &= ", " & typConnection.dbcConnector.Date2SQL(.StartTime)
 				sSQL &= ", " & typConnection.dbcConnector.Date2SQL(.ArriveTime)
 				sSQL &= ", " & typConnection.dbcConnector.Date2SQL(.EndTime)
@@ -242,9 +242,9 @@ Public Class clsManualTripPlanLine
 				sSQL &= ", [LocationStart] = " & typConnection.dbcConnector.Str2SQL(.LocationStart)
 				sSQL &= ", [LocationEnd] = " & typConnection.dbcConnector.Str2SQL(.LocationEnd)
 				sSQL &= ", [ActivityID] = " & .ActivityID
-				sSQL &= ", [Km] = " & .Km
-				sSQL &= ", [TravelTime] = " & .TravelTime
-				sSQL &= ", [ActivityTime] = " & .ActivityTime
+				sSQL &= ", [Km] = " & .Km.ToString(System.Globalization.CultureInfo.InvariantCulture)
+				sSQL &= ", [TravelTime] = " & .TravelTime.ToString(System.Globalization.CultureInfo.InvariantCulture)
+				sSQL &= ", [ActivityTime] = " & .ActivityTime.ToString(System.Globalization.CultureInfo.InvariantCulture)
 				sSQL &= ", [StartTime] = " & typConnection.dbcConnector.Date2SQL(.StartTime)
 				sSQL &= ", [ArriveTime] = " & typConnection.dbcConnector.Date2SQL(.ArriveTime)
 				sSQL &= ", [EndTime] = " & typConnection.dbcConnector.Date2SQL(.EndTime)

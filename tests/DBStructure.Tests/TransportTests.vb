@@ -383,4 +383,25 @@ Public Class TransportTests
         Assert.Contains("[ReasonNote] cannot be empty.", gchlHandler.GetMessageHistory())
         Assert.Equal(1, gtypConnection.dbcConnector.GetDataSet("SELECT * FROM [TMS_POP]").Tables(0).Rows.Count)
     End Sub
+
+    <Fact>
+    Public Sub ManualTripPlan_IsSavedAndUpdated_UnderACommaDecimalCulture_KeepingItsFractionalKm()
+        StartOnNewDatabase("TransportTripPlanTest")
+        Insert("INSERT INTO [Param] ([Param], [Code], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES ('AUTO_NUMBER', 'MANUAL_TRIP_PLAN', 4, 1, 'TMS_ManualTripPlan', 'TripPlanNo', 'TP')")
+        Dim culSaved As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Dim typPlan As New cls_TMS_ManualTripPlan With {.TotalKm = 12.5D, .EstimatedDrivingTime = 0.75D, .DateCreated = Now,
+                                                            ._PlanLines = New List(Of cls_TMS_ManualTripPlanLine) From {New cls_TMS_ManualTripPlanLine With {.ID = -1, .LocationStart = "Depot", .LocationEnd = "Dock", .Km = 12.5D, .TravelTime = 0.75D}}}
+            Assert.True(clsManualTripPlan.SaveTMS_ManualTripPlan(typPlan, gtypConnection), gchlHandler.GetMessageHistory())
+            ' The trip screen's later change of the line's distance, saved over the stored plan.
+            typPlan = clsManualTripPlan.GetTMS_ManualTripPlan(CLng(Scalar("SELECT [ID] FROM [TMS_ManualTripPlan]")), gtypConnection)
+            typPlan._PlanLines(0).Km = 7.25D
+            Assert.True(clsManualTripPlan.SaveTMS_ManualTripPlan(typPlan, gtypConnection), gchlHandler.GetMessageHistory())
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culSaved
+        End Try
+        Assert.Equal({"12.5|0.75"}, ReadLines("SELECT [TotalKm], [EstimatedDrivingTime] FROM [TMS_ManualTripPlan]"))
+        Assert.Equal({"7.25|0.75"}, ReadLines("SELECT [Km], [TravelTime] FROM [TMS_ManualTripPlanLine]"))
+    End Sub
 End Class
