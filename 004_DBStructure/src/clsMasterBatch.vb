@@ -87,6 +87,7 @@ Public Class clsMasterBatch
             If Not typConnection.dbcConnector.BeginTransaction Then Return False
             ' Must run before GetSQL_Update_VALLATRO_MasterBatch, which takes Notes from the object
             ' when building the statement.
+            Dim sNotesBeforeRegenerate As String = typVALLATRO_MasterBatch.Notes
             AddRegenerateMasterBatchNotes(typVALLATRO_MasterBatch, typConnection)
 
             sSQL = GetSQL_Update_VALLATRO_MasterBatch(typVALLATRO_MasterBatch, typConnection)
@@ -111,6 +112,7 @@ Public Class clsMasterBatch
                         ' after the rollback. When ShouldRetryDeadlock declines, False is returned
                         ' with no message from here.
                         If clsCommonFunctions.ShouldRetryDeadlock(typConnection.dbcConnector, iRetryNumber, typConnection) Then
+                            typVALLATRO_MasterBatch.Notes = sNotesBeforeRegenerate
                             Return UpdateVALLATRO_MasterBatch(typVALLATRO_MasterBatch, lstUseFormWorkCentres, lTopMostMasterBatchID, typConnection, prgProgress, lblProgress, lstNewBCQty, iRetryNumber + 1)
                         Else
                             Return False
@@ -492,6 +494,7 @@ Public Class clsMasterBatch
                 Select Case eRetVal
                     Case TrueFalseErrorType.Unexpected
                         typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                        Return False
                     Case TrueFalseErrorType.TrueFalse_FALSE
                         For iBatch As Integer = 0 To dtsDataset.Tables(0).Rows.Count - 1
                             If lblProgress IsNot Nothing Then
@@ -908,7 +911,7 @@ Public Class clsMasterBatch
                         ' instead, Quantity stays at the full request and nothing is left over.
                         dcmChildBCQty -= typBatchCard.Quantity
                         'There may be a full batch remaining - so call UpdateChildBatchCard again if there is.
-                        While Math.Round(dcmChildBCQty, 2) > 0
+                        While bRetVal AndAlso Math.Round(dcmChildBCQty, 2) > 0
                             typBatchCard.ID = 0
                             typBatchCard.Quantity = dcmChildBCQty
                             typBatchCard.QtyCompleted = 0
@@ -1067,12 +1070,12 @@ Public Class clsMasterBatch
                     dcmRemainder = decWorkCentreCapUOM - dcmRemainder
                 End If
 
-                If dcmRemainder > 0.1 Then
+                If dcmRemainder > 0.1 And iQuantity < dcmQty / decWorkCentreCapUOM Then
                     iQuantity += 1
                 End If
                 dcmCurrQty = decWorkCentreCapUOM
 
-            ElseIf dcmQty > typVALLATRO_FMWorkCentre.MaxQuantity And typVALLATRO_FMWorkCentre.MaxQuantity > 0 Then
+            ElseIf dcmQty > decWorkCentreCapUOM And typVALLATRO_FMWorkCentre.MaxQuantity > 0 Then
                 ' Above the maximum, the count is rounded up so that no batch exceeds it, and the
                 ' quantity is spread evenly. For example, 250 against a maximum of 100 gives 3
                 ' batches of 83.333, whichever way 2.5 rounds.
@@ -1241,8 +1244,9 @@ Public Class clsMasterBatch
             End If
 
         Catch ex As Exception
+            bRetVal = False
             If Not bMasterBatchResult Then
-                bRetVal = typConnection.dbcConnector.RollbackTransaction()
+                typConnection.dbcConnector.RollbackTransaction()
             End If
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
@@ -1315,7 +1319,7 @@ Public Class clsMasterBatch
             bRetVal = GetAllChildBatchCardIDs(typMasterBatch.ID, sJoinedIDString, typConnection)
             If bRetVal Then
                 Dim arrBatchIDs() As String = sJoinedIDString.Split(",")
-                ReDim alBatchCardID(arrBatchIDs.Count)
+                ReDim alBatchCardID(arrBatchIDs.Count - 1)
 
                 For i As Integer = 0 To arrBatchIDs.Count - 1
                     alBatchCardID(i) = CLng(Val(arrBatchIDs(i)))
@@ -1908,6 +1912,7 @@ Public Class clsMasterBatch
                 'Need to get all child Batch Card Lines and check those too!!!
                 GetAllChildBatchCardIDs(typMasterBatch.ID, typMasterBatch._ChildBatchCardIDs, typConnection)
             End If
+            If typMasterBatch._ChildBatchCardIDs = String.Empty Then Return True
 
             'Get all Record Locks for the child Batch Card Lines
             ' THIS SECTION CHECKS FOR ANY LOCKED CHILD BATCH CARD LINES
@@ -1960,6 +1965,7 @@ Public Class clsMasterBatch
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType.Unexpected
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                    Return False
 
                 Case TrueFalseErrorType.TrueFalse_FALSE
                     Dim sStockIssued As String = "clsMasterBatch_StockIssued"
@@ -2291,6 +2297,9 @@ Public Class clsMasterBatch
                 For iMasterBatch As Integer = 0 To dtsBCs.Tables(0).Rows.Count - 1
                     bRetVal = clsBatchCard.CancelBatchCard(CLng(dtsBCs.Tables(0).Rows(iMasterBatch).Item("ID")), True, typConnection, False, 0, prgProgressBar, lblProgress, False)
                     'DO NOT insert the Cancel transaction....  Move them to History when Archiving
+                    If bRetVal = False Then
+                        Exit For
+                    End If
                 Next iMasterBatch
 
             End If
@@ -2373,6 +2382,9 @@ Public Class clsMasterBatch
             If bRetVal Then
                 For iMasterBatch As Integer = 0 To dtsBCs.Tables(0).Rows.Count - 1
                     bRetVal = clsBatchCard.ConfirmForecast(CLng(dtsBCs.Tables(0).Rows(iMasterBatch).Item("ID")), typConnection, True, True)
+                    If bRetVal = False Then
+                        Exit For
+                    End If
                 Next iMasterBatch
 
             End If
