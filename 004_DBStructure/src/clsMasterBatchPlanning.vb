@@ -1083,9 +1083,8 @@ Public Class clsMasterBatchPlanning
                                         alBatchDetails(CInt(iInner)).sBatchNumber = dsData.Tables(0).Rows(CInt(iOuter))("BatchNumber")
                                         alBatchDetails(CInt(iInner)).sProductGroupCode = dsData.Tables(0).Rows(CInt(iOuter))("ProductGroupCode").ToString
                                         ' A product with no group gives empty text here, which
-                                        ' CLng rejects. The exception ends the fill, and the
-                                        ' buffer keeps what it already holds.
-                                        alBatchDetails(CInt(iInner)).lProductGroupID = CLng(dsData.Tables(0).Rows(CInt(iOuter))("ProductGroupID").ToString)
+                                        ' Val turns into 0.
+                                        alBatchDetails(CInt(iInner)).lProductGroupID = CLng(Val(dsData.Tables(0).Rows(CInt(iOuter))("ProductGroupID").ToString))
                                         alBatchDetails(CInt(iInner)).iQATestInterval = CInt(Val(dsData.Tables(0).Rows(CInt(iOuter))("QATestInterval").ToString))
                                         alBatchDetails(CInt(iInner)).sProductCode = dsData.Tables(0).Rows(CInt(iOuter))("ProductCode")
                                         alBatchDetails(CInt(iInner)).lStatusID = dsData.Tables(0).Rows(CInt(iOuter))("StatusID")
@@ -1606,10 +1605,12 @@ Public Class clsMasterBatchPlanning
                                 ' one-day advance is used.
                                 iAdvanceDays = 1
                             ElseIf typPrevBCPlanItem.bIsBlend And _alBatches(idx).bIsBlend Then
+                                iAdvanceDays = 0
                                 If Me.GenerateINFOMessages And Me.IsFlagSet(eBatchSchedulingFlags.ScheduleConsecutively, typConnection) Then
                                     Me.ErrorsEncountered.Add(String.Format("INFO: No advance days. Blend into Blend") & vbNewLine)
                                 End If
                             ElseIf typPrevBCPlanItem.bIsPreWeigh And _alBatches(idx).bIsPreWeigh Then
+                                iAdvanceDays = 0
                                 If Me.GenerateINFOMessages And Me.IsFlagSet(eBatchSchedulingFlags.ScheduleConsecutively, typConnection) Then
                                     Me.ErrorsEncountered.Add(String.Format("INFO: No advance days. Pre-Weigh into Pre-Weigh") & vbNewLine)
                                 End If
@@ -1703,10 +1704,9 @@ Public Class clsMasterBatchPlanning
                         ElseIf bIsNewProduct And iPrevDepth <> iDepth Then
                             ControlScheduleDates(dSchedule, bIsNewProduct, dEndDate, dtActualStartTime, typConnection)
                         ElseIf bIsNewProduct Then
-                            ' This relies on an earlier card in this run having planned blocks. If
-                            ' none has, dtnActualStartDate has no value, .Value throws, and the
-                            ' catch ends the run with False.
-                            ControlScheduleDates(dSchedule, bIsNewProduct, dEndDate, dtnActualStartDate.Value, typConnection)
+                            ' If no earlier card in this run has planned blocks, the current
+                            ' start time of the run is used.
+                            ControlScheduleDates(dSchedule, bIsNewProduct, dEndDate, dtnActualStartDate.GetValueOrDefault(dtActualStartTime), typConnection)
                         Else
                             ' For the same product, the next card follows from dActualEndDate,
                             ' which holds the start of the last planned block.
@@ -1806,6 +1806,7 @@ Public Class clsMasterBatchPlanning
                         ' These advance days are held for the next product or master-batch change,
                         ' not used for this card.
                         iLastAdvancedDays = _typAdvance.GetAdvanceDays(typPrevBCPlanItem, typConnection)
+                        sWarningWhenAdvanceDaysUsed = Nothing
 
                         If iLastAdvancedDays > 0 And IsFlagSet(eBatchSchedulingFlags.ScheduleConsecutively, typConnection) Then
 
