@@ -78,8 +78,9 @@ Public Class clsMenuStructure
 
                 ' Parents must come before their children in the list. The lookup below throws
                 ' KeyNotFoundException for a ParentID not yet in the dictionary, and the catch
-                ' then rolls back the whole save. Only entries with Active = Yes and ParentID
-                ' > 0 are remapped; all others keep their ParentID as given.
+                ' then rolls back the whole save. Entries with ParentID > 0 are remapped when
+                ' Active = Yes, or when the parent is already in the dictionary; all others
+                ' keep their ParentID as given.
                 For Each typMenuStructure As cls_MenuStructure In lstMenuStructure
                     If typMenuStructure._IsNew = False Then
                         ' Existing entries map to themselves, so the parent lookup works for
@@ -90,7 +91,7 @@ Public Class clsMenuStructure
                     End If
 
                     ' If parent is also inserted, use its new ID instead of the old one
-                    If typMenuStructure.ParentID > 0 And typMenuStructure.Active = YesNoType.Yes Then typMenuStructure.ParentID = dicMenuStructureIDs(typMenuStructure.ParentID)
+                    If typMenuStructure.ParentID > 0 And (typMenuStructure.Active = YesNoType.Yes Or dicMenuStructureIDs.ContainsKey(typMenuStructure.ParentID)) Then typMenuStructure.ParentID = dicMenuStructureIDs(typMenuStructure.ParentID)
 
                     ' Entries that are neither new, modified nor moved are not written, but
                     ' they still resolve as parents through the dictionary.
@@ -109,6 +110,7 @@ Public Class clsMenuStructure
                         bSuccess = typConnection.dbcConnector.ExecTransaction(sSQL)
                     End If
 
+                    If Not bSuccess Then Exit For
                 Next
 
             End If
@@ -389,6 +391,7 @@ Public Class clsMenuStructure
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dsData)
                 Case TrueFalseErrorType.Unknown
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                    typConnection.dbcConnector.RollbackTransaction()
                     Exit Function
 
                 Case TrueFalseErrorType.False
