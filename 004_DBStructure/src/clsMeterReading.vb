@@ -188,13 +188,17 @@ Public Class clsMeterReading
                             typMeterReading.ReferenceID = typConsignment.ID
                             typMeterReading.ReferenceTypeID = clsParamVar.GetID(typConnection, "REFERENCE_TYPE", 1, ReturnTypes.Code, False)
                             typMeterReading.ReferenceLineID = typConsignmentLines.ID
-                            If typMeterReading.ID > 0 Then
+                            If typMeterReading._IsDeleted Then
+                                Dim sSQL As String = GetSQL_Delete_MeterReading(typMeterReading, typConnection)
+                                blnIsValid = typConnection.dbcConnector.ExecTransaction(sSQL)
+                            ElseIf typMeterReading.ID > 0 Then
                                 Dim sSQL As String = GetSQL_Update_MeterReading(typMeterReading, typConnection)
                                 blnIsValid = typConnection.dbcConnector.ExecTransaction(sSQL)
                             Else
                                 Dim sSQL As String = GetSQL_Insert_MeterReading(typMeterReading, typConnection)
                                 blnIsValid = typConnection.dbcConnector.ExecTransaction(sSQL)
                             End If
+                            If Not blnIsValid Then Return False
                         Next
                     End If
                 Next
@@ -276,8 +280,8 @@ Public Class clsMeterReading
                 sSQL += ", " & typConnection.dbcConnector.Str2SQL(.Description)
                 sSQL += ", " & typConnection.dbcConnector.Str2SQL(.Value)
                 sSQL += ", " & .RecordingTypeID
-                sSQL += ", " & .Latitude
-                sSQL += ", " & .Longitude
+                sSQL += ", " & .Latitude.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL += ", " & .Longitude.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 ' The creation time comes from the server clock and the creator from the
                 ' current user, not from the reading's own fields.
                 sSQL += ", GetDate() "
@@ -315,8 +319,8 @@ Public Class clsMeterReading
                 sSQL += ", [Description] = " & typConnection.dbcConnector.Str2SQL(.Description)
                 sSQL += ", [Value] = " & typConnection.dbcConnector.Str2SQL(.Value)
                 sSQL += ", [RecordingTypeID] = " & .RecordingTypeID
-                sSQL += ", [Latitude] = " & .Latitude
-                sSQL += ", [Longitude] = " & .Longitude
+                sSQL += ", [Latitude] = " & .Latitude.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL += ", [Longitude] = " & .Longitude.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL += ", [ValueEnteredDateTime] = " & typConnection.dbcConnector.Date2SQL((.ValueEnteredDateTime))
                 sSQL += ", [ValueEnteredByID] = " & .ValueEnteredByID
                 sSQL += " WHERE "
