@@ -280,10 +280,10 @@ Public Class clsMinSalesOrder
       sSQL += " LEFT JOIN Param_ML AS PPG_ML ON PPG_ML.ParamID = PPG.ID "
       sSQL += " LEFT JOIN Product AS PR ON PR.ID = MSO.ProductID "
       sSQL += " LEFT JOIN Product_ML AS PR_ML ON PR_ML.ProductID = PR.ID "
-      ' Both bounds are strict, so an order dated exactly at a period's EffectiveFrom or
-      ' EffectiveTo is not matched by that period.
-      sSQL += " WHERE MSO.EffectiveFrom < " & typConnection.dbcConnector.Date2SQL(dteOrderDate)
-      sSQL += " AND   MSO.EffectiveTo > " & typConnection.dbcConnector.Date2SQL(dteOrderDate)
+      ' Both bounds are inclusive, so an order dated exactly at a period's EffectiveFrom or
+      ' EffectiveTo is matched by that period.
+      sSQL += " WHERE MSO.EffectiveFrom <= " & typConnection.dbcConnector.Date2SQL(dteOrderDate)
+      sSQL += " AND   MSO.EffectiveTo >= " & typConnection.dbcConnector.Date2SQL(dteOrderDate)
       sSQL += " AND   MSO.Active = " & YesNoType.Yes
       ' Global rules (no customer and no group) apply to every customer, alongside rules for
       ' this customer's group and for the customer itself.
