@@ -131,13 +131,13 @@ Partial Public Class clsNewPricingCodeVariables
     Public Function LoadAllExtraChargePricingCodes(typConsignment As cls_TMS_Consignment, lstAllChargeableProductIDs As List(Of Long), Optional IncludeNonSpecific As Boolean = True) As List(Of clsNewPricingCodeVariables) Implements INewPricingCodeVariables.LoadAllExtraChargePricingCodes
 
         Dim lstExtraChargeCodes As New List(Of clsNewPricingCodeVariables)
+        Dim oldSettings() As clsPricingEffectiveDate.EnumSearchSettings = Nothing
 
         Try
 
             Dim typPricingSearch As New cls_PricingSearch
             Dim lstPricingCodesIDs As List(Of Long)
             Dim bAddExtraCharge As Boolean = False
-            Dim oldSettings() As clsPricingEffectiveDate.EnumSearchSettings
             Dim bIsTruckingMetCode As Boolean = False
 
             lstExtraChargeCodes.Clear()
@@ -191,11 +191,12 @@ Partial Public Class clsNewPricingCodeVariables
                 End If
             Next
 
-            ' Puts back the settings saved above, so later searches on this object are not
-            ' left with the extra-charge flags.
-            SetPricingTableSearchSetting(oldSettings)
         Catch ex As Exception
             _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        Finally
+            ' Puts back the settings saved above, so later searches on this object are not
+            ' left with the extra-charge flags.
+            If oldSettings IsNot Nothing Then SetPricingTableSearchSetting(oldSettings)
         End Try
 
         Return lstExtraChargeCodes
