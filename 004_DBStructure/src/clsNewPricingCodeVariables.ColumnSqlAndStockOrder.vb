@@ -289,7 +289,7 @@ Partial Public Class clsNewPricingCodeVariables : Implements INewPricingCodeVari
                         ' This group has no Code/Desc split. The column name is the table name
                         ' plus suffix only, the default caption is the bare description, and the
                         ' width is 60 instead of 100.
-                        typColumnInfo.GridCaption = GetSQL_TableColumnGridCaption(typTable.TableEnumParamClass.TextField2, strTableDesc & strOccurenceSuffix)
+                        typColumnInfo.GridCaption = GetSQL_TableColumnGridCaption(typTable.TableEnumParamClass.TextField1, strTableDesc & strOccurenceSuffix)
                         typColumnInfo.ColumnName = GetSQL_TableColumnInternalName(strTableName & strOccurenceSuffix)
                         typColumnInfo.ColumnSQL = " ISNULL(" & typTable.SQLMLTableAlias & ".Code, " & typTable.SQLTableAlias & ".Code) AS " & typColumnInfo.ColumnName
                         typColumnInfo.SetGridColInfo(60, HorizontalAlignment.Near, enumFieldType._SearchCode)
