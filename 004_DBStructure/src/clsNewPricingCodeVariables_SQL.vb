@@ -348,7 +348,7 @@ Partial Public Class clsNewPricingCodeVariables
 
 
             sResult &= vbCrLf & vbTab & " LEFT JOIN [Param_ML] " & sMLAlias & " ON "
-            sResult &= sMLAlias & ".ParamID = " & sAlias & ".ID "
+            sResult &= sMLAlias & ".ParamID = " & sAlias & ".ID AND " & sMLAlias & ".LanguageID = " & _typConnection.chlHandler.Language.CurrentLanguageID.ToString & " "
 
         Catch ex As Exception
             _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
