@@ -145,14 +145,18 @@ Public Class clsNotification
         Dim bSucceeded As Boolean = False
 
         Try
-            ' Insert or update is chosen by reloading the record. A not-found lookup returns a
-            ' blank object with ID 0, so a new record, or one whose ID is no longer in the table,
-            ' is inserted and gets a fresh identity.
-            If GetNotification(typNotifications.ID, typConnection).ID = 0 Then
-                bSucceeded = InsertNotification(typNotifications, typConnection, bWithinTransaction)
-            Else
-                bSucceeded = UpdateNotification(typNotifications, typConnection, bWithinTransaction)
-            End If
+            ' Insert or update is chosen by reloading the record. A lookup that finds no row means
+            ' a new record, or one whose ID is no longer in the table, which is inserted and gets a
+            ' fresh identity. A lookup that fails saves nothing and is reported.
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_Notification(typConnection, " WHERE [ID] = " & typNotifications.ID))
+            Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
+                Case TrueFalseErrorType.Err_Error
+                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                Case TrueFalseErrorType.False
+                    bSucceeded = UpdateNotification(typNotifications, typConnection, bWithinTransaction)
+                Case Else
+                    bSucceeded = InsertNotification(typNotifications, typConnection, bWithinTransaction)
+            End Select
 
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
@@ -244,7 +248,11 @@ Public Class clsNotification
                 Else
                     sSQL += ", [NotificationProcessedDate] = NULL "
                 End If
-                sSQL += ", [EventGroupGuid] = " & typConnection.dbcConnector.Str2SQL(.EventGroupGuid.ToString)
+                If .EventGroupGuid = Nothing Then
+                    sSQL += ", [EventGroupGuid] = NULL "
+                Else
+                    sSQL += ", [EventGroupGuid] = " & typConnection.dbcConnector.Str2SQL(.EventGroupGuid.ToString)
+                End If
                 sSQL += ", [NumberAttempts] = " & .NumberAttempts
                 sSQL += ", [SuspendedFlag] = " & .SuspendedFlag
 
@@ -338,14 +346,15 @@ Public Class clsNotification
             Dim lstNotificationList As List(Of cls_Notification) = Populate_NotificationList(typConnection.dbcConnector.GetDataSet(sSQL), typConnection)
 
             ' Only the first matching row is returned. When nothing matches, a new blank
-            ' notification with ID 0 is returned instead of Nothing, and SaveNotification relies
-            ' on that.
+            ' notification with ID 0 is returned instead of Nothing.
             If lstNotificationList.Count > 0 Then Return lstNotificationList(0)
 
             Return New cls_Notification()
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
+
+        Return New cls_Notification()
     End Function
 
     Public Shared Function GetNotificationList(ByVal sSearchClause As String, ByVal typConnection As IConnectionVars) As List(Of cls_Notification)
