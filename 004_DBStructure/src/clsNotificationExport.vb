@@ -106,7 +106,7 @@ Public Class clsNotificationExport
         sFileName = sFileName & "." & typEventSetup.FileExtension.Replace(".", "")
 
         If sFileName.Contains("<<DATE>>") Then sFileName = Replace(sFileName, "<<DATE>>", DateTime.Today.ToString("ddMMyyyy"))
-        If sFileName.Contains("<<TIME>>") Then sFileName = Replace(sFileName, "<<TIME>>", DateTime.Today.ToString("hhmmtt"))
+        If sFileName.Contains("<<TIME>>") Then sFileName = Replace(sFileName, "<<TIME>>", DateTime.Now.ToString("hhmmtt"))
 
         'First substitute values into file name from the available fields
         For Each typField In lstAvailableFields
@@ -131,7 +131,7 @@ Public Class clsNotificationExport
 
         'Get appropriate default name for -1 value used when adding new notification profile
         Dim eType As eEventType = CInt(ManageParameters.clsParam.GetParam(typEventSetup.EventTypeID, "EVENTTYPE", typConnection.chlHandler).NumField1)
-        If sFileName.Trim = "" Then sFileName = eType.ToString() & "_" & DateTime.Today.ToString("ddMMyyyy")
+        If sFileName.Trim = ("." & typEventSetup.FileExtension.Replace(".", "")).Trim Then sFileName = eType.ToString() & "_" & DateTime.Today.ToString("ddMMyyyy") & sFileName.Trim
         'Remove any (*) numbers eg BE(1) as these are used to create BE(1) BC(1) BC(2) bookings with DebtorEvent feature
 
         sFileName = sFileName.Trim()
@@ -507,7 +507,7 @@ Public Class clsNotificationExport
                 If bIsCommaDelimit Then
                     sHeaderLine = sHeaderLine + ","
                 Else
-                    sHeaderLine = sHeaderLine + vbTab
+                    sHeaderLine = sHeaderLine + sFieldSeparator
                 End If
 
             Next
@@ -519,7 +519,7 @@ Public Class clsNotificationExport
                 If sHeaderLine.Substring(sHeaderLine.Length - 1) = "," Then sHeaderLine = sHeaderLine.Substring(0, sHeaderLine.Length - 1)
                 Return sHeaderLine
             Else
-                If sHeaderLine.Substring(sHeaderLine.Length - 1) = vbTab Then sHeaderLine = sHeaderLine.Substring(0, sHeaderLine.Length - 1)
+                If sHeaderLine.EndsWith(sFieldSeparator) Then sHeaderLine = sHeaderLine.Substring(0, sHeaderLine.Length - sFieldSeparator.Length)
             End If
 
         Catch ex As Exception
@@ -646,7 +646,7 @@ Public Class clsNotificationExport
                 Else
                     'Try to get the pod file
                     If drv.Row.Table.Columns.Contains(FIELDNAME_PODIMAGEFILENAME) Then
-                        If CBool(drv(FIELDNAME_PODIMAGEFILENAME)) Then
+                        If Not String.IsNullOrEmpty(drv(FIELDNAME_PODIMAGEFILENAME).ToString) Then
                             Dim typClone As IConnectionVars = clsCommonFunctions.CloneConnection(typConnection)
                             sFileName = drv(FIELDNAME_PODIMAGEFILENAME).ToString
                             sImage = GetPODImageFileAsBase64String(sFileName, lImageFormatID, CType(typClone, clsConnectionVars))
@@ -1617,21 +1617,23 @@ WriteFileComplete:
                 Return False
             End If
 
-            Dim px = New DevExpress.Pdf.PdfDocumentProcessor()
-            px.LoadDocument(sFileName)
-            If eFormat = EImageFormat.PDF Then
-                ' The document goes into strResult, which the caller owns and must rewind before
-                ' reading.
-                px.SaveDocument(strResult)
-            Else
-                ' A format outside this list writes nothing and still returns True.
-                Select Case eFormat
-                    Case EImageFormat.JPG, EImageFormat.GIF, EImageFormat.PNG, EImageFormat.BMP, EImageFormat.TIF
-                        Dim imgfmt As System.Drawing.Imaging.ImageFormat = clsCommonFunctions.GetImagingFormatFromFormat(eFormat, typConnection)
-                        Dim bmp As Bitmap = px.CreateBitmap(1, 1000)
-                        bmp.Save(strResult, imgfmt)
-                End Select
-            End If
+            Using px = New DevExpress.Pdf.PdfDocumentProcessor()
+                px.LoadDocument(sFileName)
+                If eFormat = EImageFormat.PDF Then
+                    ' The document goes into strResult, which the caller owns and must rewind before
+                    ' reading.
+                    px.SaveDocument(strResult)
+                Else
+                    ' A format outside this list writes nothing and still returns True.
+                    Select Case eFormat
+                        Case EImageFormat.JPG, EImageFormat.GIF, EImageFormat.PNG, EImageFormat.BMP, EImageFormat.TIF
+                            Dim imgfmt As System.Drawing.Imaging.ImageFormat = clsCommonFunctions.GetImagingFormatFromFormat(eFormat, typConnection)
+                            Using bmp As Bitmap = px.CreateBitmap(1, 1000)
+                                bmp.Save(strResult, imgfmt)
+                            End Using
+                    End Select
+                End If
+            End Using
 
             Return True
         Catch ex As Exception
@@ -1922,6 +1924,10 @@ WriteFileComplete:
 
         Dim msData As MemoryStream = GetExportStream(CType(clsParamVar.GetEnum(typConnection, "NOTIFICATION_DATATYPE", typNotification.NotificationDataTypeID), eNotificationDataType),
                                                      typEvent, lstFields, lstAvailableFields, lstData, typConnection, lstErrors, sImageSourceField)
+        If msData Is Nothing Then
+            typConnection.chlHandler.LogError(MethodBase.GetCurrentMethod.Name, $"No export data to upload to {typEvent.Url}")
+            Return False
+        End If
 
         ' Built once, before the loop, from the same stream every attempt uploads. The stream is
         ' left open and rewound before each upload.
@@ -1983,7 +1989,7 @@ WriteFileComplete:
             If sFilename.EndsWith(".json", StringComparison.OrdinalIgnoreCase) Then
                 Try
                     Dim jsonArray As JArray = JArray.Parse(sRaw)
-                    For Each obj As JObject In jsonArray
+                    For Each obj As JObject In jsonArray.OfType(Of JObject)()
                         If obj.ContainsKey("AttachmentBytes") Then
                             obj("AttachmentBytes") = "Data removed as too large to log"
                         End If
@@ -2334,7 +2340,7 @@ WriteFileComplete:
 
             ' AttachmentBytes is replaced only in the parsed copy used for logs. sJson, which is
             ' what gets posted, keeps the data.
-            For Each obj As JObject In jsonArray
+            For Each obj As JObject In jsonArray.OfType(Of JObject)()
                 If obj.ContainsKey("AttachmentBytes") Then
                     obj("AttachmentBytes") = "Data removed as too large to log"
                 End If
