@@ -135,7 +135,7 @@ Public Class clsNotificationRecipient
 
 			Next
 			If Not bWithinTransaction Then
-				bResult = typConnection.dbcConnector.CommitTransaction()
+				If bResult OrElse lstNotificationRecipient.Count = 0 Then bResult = typConnection.dbcConnector.CommitTransaction()
 				If Not bResult Then
 					typConnection.dbcConnector.RollbackTransaction()
 					typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
@@ -289,6 +289,7 @@ Public Class clsNotificationRecipient
 		Catch excError As Exception
 			typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, excError)
 		End Try
+		Return New cls_NotificationRecipient
 	End Function
 
 	Public Shared Function GetNotificationRecipientList(ByVal sSearchClause As String, typConnection As IConnectionVars) As List(Of cls_NotificationRecipient)
