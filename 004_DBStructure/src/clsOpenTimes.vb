@@ -81,6 +81,10 @@ Public Class clsOpenTimes
                 sSQL += " WHERE "
                 sSQL += " Type = " & iType & " AND SenderReceiverID = " & lSenderReceiverID
                 UpdateOpenTimesDataset = typConnection.dbcConnector.ExecSQL(sSQL)
+                If UpdateOpenTimesDataset = False Then
+                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                    Exit Function
+                End If
             Catch ex As Exception
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
                 sSQL = ""
