@@ -258,12 +258,14 @@ Public Class clsPOD
                             sImageFileFullPath = ""
                             .PODImage = GetPDFIcon(typConnection)
                         Else
-                            Dim documentProcessor As PdfDocumentProcessor = New PdfDocumentProcessor()
-                            Dim str As New IO.MemoryStream(oFile.FileContent)
-                            documentProcessor.LoadDocument(str)
-                            ' Renders page 1 with its longest edge at 190 pixels as a preview.
-                            Dim img = documentProcessor.CreateBitmap(1, 190)
-                            .PODImage = img
+                            Using documentProcessor As PdfDocumentProcessor = New PdfDocumentProcessor()
+                                Using str As New IO.MemoryStream(oFile.FileContent)
+                                    documentProcessor.LoadDocument(str)
+                                    ' Renders page 1 with its longest edge at 190 pixels as a preview.
+                                    Dim img = documentProcessor.CreateBitmap(1, 190)
+                                    .PODImage = img
+                                End Using
+                            End Using
                         End If
                     Else
                         sImageFileFullPath &= typReceiptD.PODImageFilename
