@@ -187,7 +187,7 @@ Public Class clsPODPrint
                     sSQL &= "From "
                     sSQL &= "	TMS_Consignment "
                     sSQL &= "INNER JOIN TMS_ConsignmentLine ConsignmentLine ON ConsignmentLine.ConsignmentID  = TMS_Consignment.ID "
-                    sSQL &= "LEFT JOIN TMS_CNItemLine AS ConsignmentItem ON ConsignmentItem.ConsignmentLineID = ConsignmentLine.ID "
+                    sSQL &= "LEFT JOIN TMS_CNItemLine AS ConsignmentItem ON ConsignmentItem.ConsignmentLineID = ConsignmentLine.ID AND TMS_Consignment.PODID <> " & lPODID & " "
                     sSQL &= "LEFT JOIN Param AS P_Commodity on P_Commodity.ID = ConsignmentLine.CommodityID  "
                     sSQL &= "WHERE  TMS_Consignment.ID = " & lConsignmentID
                     ' Lines whose commodity has FlagField1 = 1 are counted as pallets and all
@@ -217,7 +217,7 @@ Public Class clsPODPrint
                     sSQL &= "From "
                     sSQL &= "	TMS_Consignment "
                     sSQL &= "INNER JOIN TMS_ConsignmentLine ConsignmentLine ON ConsignmentLine.ConsignmentID  = TMS_Consignment.ID "
-                    sSQL &= "LEFT JOIN TMS_CNItemLine AS ConsignmentItem ON ConsignmentItem.ConsignmentLineID = ConsignmentLine.ID "
+                    sSQL &= "LEFT JOIN TMS_CNItemLine AS ConsignmentItem ON ConsignmentItem.ConsignmentLineID = ConsignmentLine.ID AND TMS_Consignment.PODID <> " & lPODID & " "
                     sSQL &= "LEFT JOIN Param AS P_Commodity on P_Commodity.ID = ConsignmentLine.CommodityID  "
                     sSQL &= "WHERE  TMS_Consignment.ID = " & lConsignmentID
                     sSQL &= "       AND  P_Commodity.FlagField1 = 1 "
@@ -283,10 +283,10 @@ Public Class clsPODPrint
             If sSectionName = "<HEADER>" Or _iPageNumber = 0 Then
 
                 If _iPageNumber > 0 Then
-                    'Make the _spages array one bigger
-                    ReDim Preserve _sPages(_sPages.Length)
                     'closethe report tag.
                     _sPages(_sPages.Length - 1) = _sCurrPage.ToString & "</REPORT>"
+                    'Make the _spages array one bigger
+                    ReDim Preserve _sPages(_sPages.Length)
                 End If
 
                 'Reset the current page and height
@@ -395,7 +395,7 @@ Public Class clsPODPrint
             End If
 
             'Find the length of the section
-            intCount = intEndTagPosition - intStartTagPosition + 1
+            intCount = intEndTagPosition - intStartTagPosition
 
             'Extract the section from the current report
             sReturnXML = sInXML.Substring(intStartTagPosition, intCount)
