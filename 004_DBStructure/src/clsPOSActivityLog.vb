@@ -146,6 +146,7 @@ Public Class clsPOSActivityLog
                 sSQL = " UPDATE [POSActivityLog] "
                 sSQL = sSQL & " SET "
                 sSQL = sSQL & "  [EmployeeID] = " & .EmployeeID
+                sSQL = sSQL & ", [POSActivityID] = " & CInt(.POSActivityID)
                 sSQL = sSQL & ", [TillRegisterID] = " & .TillRegisterID
                 sSQL = sSQL & ", [ActivityTime] = " & typConnection.dbcConnector.Date2SQL(.ActivityTime)
                 sSQL = sSQL & ", [SalesOrderID] = " & .SalesOrderID
