@@ -96,8 +96,9 @@ Public Class clsPOSAttribute
 
     Public Shared Function InsertPOSAttribute(typPOSAttribute As cls_POSAttribute, typConnection As IConnectionVars) As Boolean
         Dim blnReturn As Boolean = False
+        Dim blnInTransaction As Boolean = False
         Try
-            Dim blnInTransaction As Boolean = typConnection.dbcConnector.IsInTransaction
+            blnInTransaction = typConnection.dbcConnector.IsInTransaction
             Dim strSQL As String = ""
             ' A value of exactly vbNullChar means there is nothing to store: no row is written
             ' and the call still reports success.
@@ -118,7 +119,7 @@ Public Class clsPOSAttribute
                 End If
             End If
         Catch ex As Exception
-            typConnection.dbcConnector.RollbackTransaction()
+            If Not blnInTransaction Then typConnection.dbcConnector.RollbackTransaction()
             typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try
         Return blnReturn
@@ -283,7 +284,7 @@ Public Class clsPOSAttribute
                 typPOSAttribute.AttributeList = GetPOSAttributes("WHERE ReferenceTypeID = " & typPOSAttribute.ReferenceTypeID & " AND ReferenceID = " & typPOSAttribute.ID, typConnection)
             End If
         Catch ex As Exception
-            typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+            typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try
     End Function
     Public Function GetAttributesFromNewObject(typPOSAttribute As LANTAVIA.Entities.cls_POSAttributeBase, objPOSObject As Object, typConnection As IConnectionVars)
@@ -325,6 +326,8 @@ Public Class clsPOSAttribute
                                     ' Arial gives "Arial|9.75|1". SizeInPoints.ToString
                                     ' follows the current culture's decimal separator.
                                     typAttribute.AttributeValue = fntTemp.Name.ToString & "|" & fntTemp.SizeInPoints.ToString & "|" & Val(fntTemp.Style)
+                                Case GetType(Boolean)
+                                    typAttribute.AttributeValue = tpiProperty.GetValue(objPOSObject).ToString
                                 Case Else
                                     ' Unknown types are only logged. The attribute is still
                                     ' added below under its name.
@@ -340,7 +343,7 @@ Public Class clsPOSAttribute
                 End If
             Next
         Catch ex As Exception
-            typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+            typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try
     End Function
     Friend Sub Save(typPOSAttribute As cls_POSAttribute, typConnection As IConnectionVars)
@@ -361,7 +364,7 @@ Public Class clsPOSAttribute
                 UpdatePOSAttribute(typPOSAttribute, typConnection)
             End If
         Catch ex As Exception
-            typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+            typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try
     End Sub
     Friend Sub Delete(typPOSAttribute As LANTAVIA.Entities.cls_POSAttribute, typConnection As IConnectionVars)
@@ -371,7 +374,7 @@ Public Class clsPOSAttribute
                 DeletePOSAttribute(typPOSAttribute, typConnection)
             End If
         Catch ex As Exception
-            typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+            typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try
     End Sub
 End Class
