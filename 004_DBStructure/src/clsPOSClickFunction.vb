@@ -135,10 +135,11 @@ Public Class clsPOSClickFunction
     ''' </summary>
     Public Shared Function SavePOSClickFunctions(lPOSReferenceID As Int64, lPOSReferenceTypeID As Int64, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars, lstClickFunctions As List(Of LANTAVIA.Entities.cls_POSClickFunction)) As Boolean
         Dim blnReturn As Boolean = False
+        Dim blnFailed As Boolean = False
         Try
 
-            ' Each write reports its own failure to the handler. The value returned is the result
-            ' of the last item written, so an empty list, or one with no pending changes, returns
+            ' Each write reports its own failure to the handler. The value returned is False if
+            ' any item written fails, and an empty list, or one with no pending changes, returns
             ' False.
             For Each objClickFunction As LANTAVIA.Entities.cls_POSClickFunction In lstClickFunctions
                 Select Case objClickFunction.State
@@ -146,20 +147,23 @@ Public Class clsPOSClickFunction
                         objClickFunction.ReferenceID = lPOSReferenceID
                         objClickFunction.ReferenceTypeID = lPOSReferenceTypeID
                         blnReturn = InsertPOSClickFunction(objClickFunction, typConnection)
+                        blnFailed = blnFailed OrElse Not blnReturn
                     Case LANTAVIA.Enums.ePOSObjectState.Modified
                         blnReturn = UpdatePOSClickFunction(objClickFunction, typConnection)
+                        blnFailed = blnFailed OrElse Not blnReturn
                     Case LANTAVIA.Enums.ePOSObjectState.Deleted
                         blnReturn = DeletePOSClickFunction(objClickFunction, typConnection)
+                        blnFailed = blnFailed OrElse Not blnReturn
                     Case Else
                         'shouldn't happen
                 End Select
             Next
-            Return blnReturn
+            Return blnReturn AndAlso Not blnFailed
 
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
-        Return blnReturn
+        Return blnReturn AndAlso Not blnFailed
     End Function
 
     Public Shared Function GetSQL_Insert_POSClickFunction(ByVal typPOSClickFunction As LANTAVIA.Entities.cls_POSClickFunction, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars) As String
@@ -290,6 +294,7 @@ Public Class clsPOSClickFunction
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
+        Return New LANTAVIA.Entities.cls_POSClickFunction
     End Function
 
     Public Shared Function GetPOSClickFunctionList(ByVal sSearchClause As String, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars) As List(Of LANTAVIA.Entities.cls_POSClickFunction)
