@@ -223,33 +223,36 @@ Public Class clsPOSDataBinding
 #Region "Save"
 
   ''' <summary>
-  ''' Saves each item by its State; items in any other state are skipped. The result is only that of
-  ''' the last item acted on, so an earlier failure can be hidden by a later success, and an empty
-  ''' list returns False.
+  ''' Saves each item by its State; items in any other state are skipped. The result is False if any
+  ''' item acted on fails, and an empty list returns False.
   ''' </summary>
   Public Shared Function SavePOSDataBindings(ByVal lPOSReferenceID As Long, ByVal lPOSReferenceTypeID As Long, ByVal typConnection As IConnectionVars, ByVal lstDataBindings As List(Of cls_POSDataBinding)) As Boolean
 
     Dim bSuccess As Boolean = False
+    Dim bFailed As Boolean = False
 
     Try
 
       For Each pdbItem As cls_POSDataBinding In lstDataBindings
         If pdbItem.State = ePOSObjectState.Added Then
           bSuccess = InsertPOSDataBinding(pdbItem, typConnection)
+          bFailed = bFailed OrElse Not bSuccess
         ElseIf pdbItem.State = ePOSObjectState.Modified Then
           bSuccess = UpdatePOSDataBinding(pdbItem, typConnection)
+          bFailed = bFailed OrElse Not bSuccess
         ElseIf pdbItem.State = ePOSObjectState.Deleted Then
           bSuccess = DeletePOSDataBinding(pdbItem, typConnection)
+          bFailed = bFailed OrElse Not bSuccess
         End If
       Next
 
-      Return bSuccess
+      Return bSuccess AndAlso Not bFailed
 
     Catch ex As Exception
       typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
     End Try
 
-    Return bSuccess
+    Return bSuccess AndAlso Not bFailed
 
   End Function
 
