@@ -147,6 +147,7 @@ Public Class clsPOSGrid
         Catch ex As Exception
             ' Rolling back in the Catch keeps an exception from a child save from leaving the
             ' transaction open.
+            bResult = False
             typConnection.dbcConnector.RollbackTransaction()
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
@@ -217,6 +218,7 @@ Public Class clsPOSGrid
                 typConnection.dbcConnector.ClearErrorException()
             End If
         Catch ex As Exception
+            bResult = False
             typConnection.dbcConnector.RollbackTransaction()
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
@@ -262,6 +264,7 @@ Public Class clsPOSGrid
                 typConnection.dbcConnector.ClearErrorException()
             End If
         Catch ex As Exception
+            bResult = False
             typConnection.dbcConnector.RollbackTransaction()
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
