@@ -167,6 +167,8 @@ Public Class clsPOSLabel
             Next typPOSAttribute
 
             For Each typPOSDataBinding As cls_POSDataBinding In typPOSLabel.DataBindingList
+                typPOSDataBinding.ReferenceID = typPOSLabel.ID
+                typPOSDataBinding.ReferenceTypeID = typPOSLabel.ReferenceTypeID
                 clsPOSDataBinding.InsertPOSDataBinding(typPOSDataBinding, typConnection)
             Next typPOSDataBinding
 
