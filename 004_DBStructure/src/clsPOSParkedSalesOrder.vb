@@ -376,7 +376,7 @@ Public Class clsPOSParkedSalesOrder
 
     Try
       ' The result of the clause overload is returned as it is, including Nothing on error.
-      Return (GetPOSParkedSalesOrder(" WHERE [ID] = " & lPOSParkedSalesOrderID, typConnection))
+      Return (GetPOSParkedSalesOrder(" WHERE [ppso].[ID] = " & lPOSParkedSalesOrderID, typConnection))
 
     Catch ex As Exception
       typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, vbCritical)
@@ -486,10 +486,10 @@ Public Class clsPOSParkedSalesOrder
             '1-Build sql statement
             Dim strSQL As String = ""
             ' lExceptID excludes one record, so an existing row can be checked against the others.
-            ' For example, "TILL1" with 7 adds " WHERE [MachineName] = Str2SQL("TILL1") AND [ID]
-            ' <> 7". The default 0 excludes nothing unless a row has ID 0. The joined query
+            ' For example, "TILL1" with 7 adds " WHERE [MachineName] = Str2SQL("TILL1") AND
+            ' [ppso].[ID] <> 7". The default 0 excludes nothing unless a row has ID 0. The joined query
             ' applies, so rows lacking an Employee or SalesOrder match do not count.
-            strSQL = GetSQL_POSParkedSalesOrder(typConnection, " WHERE [MachineName] = " & typConnection.dbcConnector.Str2SQL(sCode) & " AND [ID] <> " & lExceptID)
+            strSQL = GetSQL_POSParkedSalesOrder(typConnection, " WHERE [MachineName] = " & typConnection.dbcConnector.Str2SQL(sCode) & " AND [ppso].[ID] <> " & lExceptID)
 
             '2-Run query and check if empty
             Dim typDataset As DataSet = typConnection.dbcConnector.GetDataSet(strSQL)
