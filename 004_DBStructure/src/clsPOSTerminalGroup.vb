@@ -86,8 +86,9 @@ Public Class clsPOSTerminalGroup
 
                         With row
                             typPOSTerminalGroup.ID = CType(.Item("ID"), Long)
-                            typPOSTerminalGroup.Name = .Item("Name")
-                            typPOSTerminalGroup.Description = .Item("Description")
+                            typPOSTerminalGroup.Name = .Item("Name").ToString
+                            typPOSTerminalGroup.Description = .Item("Description").ToString
+                            typPOSTerminalGroup.Active = CInt(.Item("Active").ToString)
                         End With
 
                         typPOSTerminalGroups.Add(typPOSTerminalGroup)
