@@ -136,10 +136,10 @@ Public Class clsPOSTerminalGroupMachine
             bSuccess = typConnection.dbcConnector.ExecTransaction(sSQL)
 
             sSQL = GetSQL_Insert_POSTerminalGroupMachine(typPOSTerminalGroupMachine, typConnection)
-            bSuccess = typConnection.dbcConnector.ExecTransaction(sSQL)
+            If bSuccess Then bSuccess = typConnection.dbcConnector.ExecTransaction(sSQL)
 
-            ' Only the insert's result decides the commit, because bSuccess is overwritten after
-            ' the delete.
+            ' The insert runs only if the delete succeeded, so both must succeed before the
+            ' commit.
             If bSuccess Then bSuccess = typConnection.dbcConnector.CommitTransaction()
 
             If Not bSuccess Then
@@ -251,7 +251,7 @@ Public Class clsPOSTerminalGroupMachine
                 sSQL += " = "
                 ' The WHERE uses the record's ID, so MachineName can itself be changed by this
                 ' update.
-                sSQL += .ID
+                sSQL &= .ID
             End With
 
         Catch ex As Exception
