@@ -106,7 +106,7 @@ Public Class clsPOSTextbox
             Dim sSQLStr As String = GetSQL_Insert_POSTextbox(typPOSTextbox, typConnection)
             bReturn = typConnection.dbcConnector.ExecTransaction(sSQLStr)
             ' Identity is read straight after the INSERT and before any child insert, so the
-            ' attributes and click functions below are keyed to the new row.
+            ' attributes, data bindings and click functions below are keyed to the new row.
             typPOSTextbox.ID = typConnection.dbcConnector.Identity
             ' The reference type is looked up, not taken from the caller, so children are always
             ' saved under the POSTextbox reference type.
@@ -118,6 +118,8 @@ Public Class clsPOSTextbox
                 clsPOSAttribute.InsertPOSAttribute(typAttribute, typConnection)
             Next
             For Each typDataBinding In typPOSTextbox.DataBindingList
+                typDataBinding.ReferenceID = typPOSTextbox.ID
+                typDataBinding.ReferenceTypeID = typPOSTextbox.ReferenceTypeID
                 clsPOSDataBinding.InsertPOSDataBinding(typDataBinding, typConnection)
             Next
             For Each typClickFunction In typPOSTextbox.ClickFunctionList
