@@ -170,6 +170,8 @@ Public Class clsPOSTreeList
 			Next
 
 			For Each dbDataBinding As cls_POSDataBinding In typPOSTreeList.DataBindingList
+				dbDataBinding.ReferenceID = typPOSTreeList.ID
+				dbDataBinding.ReferenceTypeID = typPOSTreeList.ReferenceTypeID
 				clsPOSDataBinding.InsertPOSDataBinding(dbDataBinding, typConnection)
 			Next
 
