@@ -31,6 +31,8 @@ Partial Public Class clsPackageNumber
                 Select Case eSearch
                     Case AdvancedTextBox.eSearchField.Code
                         sSQL &= " [PackageNumber] = " & chlHandler.DatabaseObject.Str2SQL(sCode)
+                    Case Else
+                        Return False
                 End Select
             End If
 
