@@ -36,8 +36,7 @@ Public Class clsPackagePrint
       Dim bIsSuccessful As Boolean = False
       Try
          'Call the procedure with a List(Of long) containing the single packageID
-         PrintDocument(New List(Of Long) From {lPackageID}, bAlreadyDespatched, typConnection, bPrintToPrinter, sPrinterName, bSuppressErrors)
-         bIsSuccessful = True
+         bIsSuccessful = PrintDocument(New List(Of Long) From {lPackageID}, bAlreadyDespatched, typConnection, bPrintToPrinter, sPrinterName, bSuppressErrors)
       Catch Err As Exception
          typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, Err, MsgBoxStyle.Critical)
       End Try
@@ -48,12 +47,12 @@ Public Class clsPackagePrint
    ''' Groups the packages by label format and builds one page per data row. It then prints or
    ''' previews all pages in one job and sets IsPrinted on the packages.
    ''' </summary>
-   Private Shared Sub PrintDocument(ByVal lstPackages As List(Of Long) _
+   Private Shared Function PrintDocument(ByVal lstPackages As List(Of Long) _
                                     , ByVal bAlreadyDespatched As Boolean _
                                     , ByVal typConnection As IConnectionVars _
                                     , Optional ByVal bPrintToPrinter As Boolean = False _
                                     , Optional ByVal sPrinterName As String = "" _
-                                    , Optional ByVal bSuppressErrors As Boolean = False)
+                                    , Optional ByVal bSuppressErrors As Boolean = False) As Boolean
       Try
 
          Dim sPrintingFormat As String = ""
@@ -65,6 +64,7 @@ Public Class clsPackagePrint
          Dim bMoreDataExists As Boolean = False
          Dim iRecordNo As Integer = 0
          Dim lstPackagesFromDB As New List(Of cls_WMS_Package)
+         Dim bPrintFailed As Boolean = False
 
          Dim lstPackageNumbersFromDB As New List(Of cls_WMS_PackageNumber)
          Dim dctTempFormatNums As New Dictionary(Of String, List(Of Long))
@@ -136,6 +136,8 @@ Public Class clsPackagePrint
                End While
 
 
+            Else
+               dctTempFormatNums(stuInfo).Clear()
             End If
             'make sure more data exists
             If dctTempFormatNums.Count > Count Then
@@ -183,6 +185,7 @@ Public Class clsPackagePrint
                   ' Cleared after reporting so that the next print does not report the same error
                   ' again.
                   Print_Preview.PrintPreview.ErrorException = Nothing
+                  bPrintFailed = True
                End If
 
             End If
@@ -198,7 +201,7 @@ Public Class clsPackagePrint
          sFlatSQL = "UPDATE WMS_Package " &
              "SET IsPrinted = " & 1 & " " &
              "WHERE ID IN ("
-         ' Every collected ID from every group is flagged, whether or not its group returned data.
+         ' The IDs of every group that returned data are flagged; groups without data were emptied above.
          For Each stuKey In dctTempFormatNums.Keys
             For recordNumber = 0 To dctTempFormatNums(stuKey).Count - 1
 
@@ -215,17 +218,21 @@ Public Class clsPackagePrint
          sFlatSQL &= " )"
 
 
-         typConnection.dbcConnector.ExecSQL(sFlatSQL)
+         If Not bPrintFailed AndAlso Not sFlatSQL.EndsWith("( )") Then
+            typConnection.dbcConnector.ExecSQL(sFlatSQL)
+         End If
 
          'reset printing margin
          SetPrintingMargin(typConnection)
+         Return Not bPrintFailed
 
       Catch Err As Exception
          typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, Err, MsgBoxStyle.Critical)
       End Try
+      Return False
 
 
-   End Sub
+   End Function
 
    ''' <summary>
    ''' Fills sPrintingFormat with the template of the format and returns its data for the given
@@ -322,11 +329,15 @@ Public Class clsPackagePrint
          Next
 
          'Add the image name to the page after it has been created from the String xml
-         sbrPage.Replace("%BarcodeName%", "BarCode" & iRow)
-         sbrPage.Replace("%Alt_BarcodeName%", "BarCode" & iRow)
-         sbrPage.Replace("%ConcatBarcodeName%", "ConcatBarcode" & iRow)
-         sbrPage.Replace("%Alt_ConcatBarcodeName%", "ConcatBarcode" & iRow)
-         sbrPage.Replace("%ConcatBarcode2Name%", "ConcatBarcode2Name" & iRow)
+         Dim iImage As Integer = iRow
+         While hstImages.ContainsKey("BARCODE" & iImage)
+            iImage += 1
+         End While
+         sbrPage.Replace("%BarcodeName%", "BarCode" & iImage)
+         sbrPage.Replace("%Alt_BarcodeName%", "Alt_BarCode" & iImage)
+         sbrPage.Replace("%ConcatBarcodeName%", "ConcatBarcode" & iImage)
+         sbrPage.Replace("%Alt_ConcatBarcodeName%", "Alt_ConcatBarcode" & iImage)
+         sbrPage.Replace("%ConcatBarcode2Name%", "ConcatBarcode2Name" & iImage)
 
          Dim bIsShippingLabel As Boolean = False
          ' Only a 20-character barcode starting with "00" is treated as a shipping label when the
@@ -336,16 +347,16 @@ Public Class clsPackagePrint
             'This is a real shipping label
             bIsShippingLabel = True
          End If
-         hstImages("BARCODE" & iRow) = clsBarCodeInfo.GetBarCodeImage("PACKAGE_LABEL", dtsPrintData.Tables(0).Rows(iRow).Item("BarCode"), typConnection, bIsShippingLabel)
-         hstImages("ALT_BARCODE" & iRow) = clsBarCodeInfo.GetBarCodeImage("PACKAGE_ALT_LABEL", dtsPrintData.Tables(0).Rows(iRow).Item("BarCode"), typConnection, bIsShippingLabel)
+         hstImages("BARCODE" & iImage) = clsBarCodeInfo.GetBarCodeImage("PACKAGE_LABEL", dtsPrintData.Tables(0).Rows(iRow).Item("BarCode"), typConnection, bIsShippingLabel)
+         hstImages("ALT_BARCODE" & iImage) = clsBarCodeInfo.GetBarCodeImage("PACKAGE_ALT_LABEL", dtsPrintData.Tables(0).Rows(iRow).Item("BarCode"), typConnection, bIsShippingLabel)
 
          'the barcode is needed in a specific format, so a concatenated barcode image is created as well
          If dtsPrintData.Tables(0).Columns.Contains("ConcatBarCode") Then
-            hstImages("CONCATBARCODE" & iRow) = clsBarCodeInfo.GetBarCodeImage("PACKAGE_PROD_LABEL", dtsPrintData.Tables(0).Rows(iRow).Item("ConcatBarCode").ToString, typConnection, True)
-            hstImages("ALT_CONCATBARCODE" & iRow) = clsBarCodeInfo.GetBarCodeImage("PACKAGE_ALT_PROD_LABEL", dtsPrintData.Tables(0).Rows(iRow).Item("ConcatBarCode").ToString, typConnection, True)
+            hstImages("CONCATBARCODE" & iImage) = clsBarCodeInfo.GetBarCodeImage("PACKAGE_PROD_LABEL", dtsPrintData.Tables(0).Rows(iRow).Item("ConcatBarCode").ToString, typConnection, True)
+            hstImages("ALT_CONCATBARCODE" & iImage) = clsBarCodeInfo.GetBarCodeImage("PACKAGE_ALT_PROD_LABEL", dtsPrintData.Tables(0).Rows(iRow).Item("ConcatBarCode").ToString, typConnection, True)
 
             If dtsPrintData.Tables(0).Rows(iRow).Item("ConcatBarCode2").ToString <> "" Then
-               hstImages("CONCATBARCODE2NAME" & iRow) = clsBarCodeInfo.GetBarCodeImage("PACKAGE_ALT_PROD_LABEL", dtsPrintData.Tables(0).Rows(iRow).Item("ConcatBarCode2").ToString, typConnection, True)
+               hstImages("CONCATBARCODE2NAME" & iImage) = clsBarCodeInfo.GetBarCodeImage("PACKAGE_ALT_PROD_LABEL", dtsPrintData.Tables(0).Rows(iRow).Item("ConcatBarCode2").ToString, typConnection, True)
             End If
          End If
          Return sbrPage.ToString
