@@ -23,6 +23,7 @@ Public Class clsPackageSheetPrint
     Private _iFooterHeight As Integer
     Private _iPackageCounter As Integer
     Private _bMoreToCome As Boolean
+    Private _bFailed As Boolean
     Private _iCurrPageHeight As Integer
     Private _hstImages As New Hashtable
 
@@ -58,7 +59,7 @@ Public Class clsPackageSheetPrint
             lstPackageIDs.Add(lPackageID)
             Dim printing As New clsPackageSheetPrint(lstPackageIDs, typConnection)
             printing.PrintDocument(typConnection, bPrintToPrinter, sPrinterName, bSuppressErrors)
-            PrintPackage = True
+            PrintPackage = Not printing._bFailed
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
@@ -123,6 +124,7 @@ Public Class clsPackageSheetPrint
             End If
 
         Catch ex As Exception
+            _bFailed = True
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
     End Sub
@@ -168,6 +170,7 @@ Public Class clsPackageSheetPrint
                 ' Room for lines = page height - header - footer. Example: 297 - 40 - 20 =
                 ' 237; with 15-high lines, 15 fit (225) and a 16th would need 15 with only 12
                 ' left.
+                _bMoreToCome = False
                 _stbCurrentPage.Append(GetPackageLines(CInt(dPageHeight - _iCurrPageHeight - _iFooterHeight), iSectionHeight, typConnection))
                 _iCurrPageHeight += iSectionHeight
                 iSectionHeight = 0
@@ -198,6 +201,7 @@ Public Class clsPackageSheetPrint
             preview.PrintPreview(_sPages, typConnection.chlHandler.ApplicationObject, _hstImages, Nothing)
 
         Catch ex As Exception
+            _bFailed = True
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
     End Sub
