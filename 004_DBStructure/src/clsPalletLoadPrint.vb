@@ -17,6 +17,7 @@ Public Class clsPalletLoadPrint
     Private _iPackageCounter As Integer
     Private _bLineContinued As Boolean
     Private _bMoreToCome As Boolean
+    Private _bOutputFailed As Boolean
     Private Shared _bReprinted As Boolean
     Private _iCurrPageHeight As Integer
     Private _typPalletLoad As LANTAVIA.Entities.cls_WMS_PalletLoad
@@ -65,8 +66,8 @@ Public Class clsPalletLoadPrint
 
             typPrint = New clsPalletLoadPrint(typPalletLoad, typConnection)
             ' Folder and file name are joined as given, so the folder must end with a path
-            ' separator. Success means at least one page was built.
-            If typPrint.PrintDocument(False, typConnection, Nothing, sPdfOutputFolder & sFilename).Length > 0 Then
+            ' separator. Success means at least one page was built and the output raised no error.
+            If typPrint.PrintDocument(False, typConnection, Nothing, sPdfOutputFolder & sFilename).Length > 0 AndAlso Not typPrint._bOutputFailed Then
                 PrintPalletLoadToPDF = True
             End If
             typPrint.Dispose()
@@ -242,11 +243,13 @@ Public Class clsPalletLoadPrint
             ' the next print would report it again.
             If Print_Preview.PrintPreview.ErrorException IsNot Nothing Then
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, Print_Preview.PrintPreview.ErrorException, MsgBoxStyle.Critical)
+                _bOutputFailed = True
 
                 Print_Preview.PrintPreview.ErrorException = Nothing
 
             End If
         Catch ex As Exception
+            _bOutputFailed = True
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
         Return _sPages
@@ -299,6 +302,7 @@ Public Class clsPalletLoadPrint
             Dim iLineHeight As Integer
             Dim iHeaderTop As Integer = _iCurrPageHeight
             Dim decQuantity As Decimal
+            Dim iFirstLine As Integer = _iPackageCounter
 
             ' If there is no PalletLine format, the line height stays 0 and every line fits on
             ' the first page.
@@ -308,7 +312,7 @@ Public Class clsPalletLoadPrint
             ' that did not fit. When all lines are placed, it ends at Count.
             For _iPackageCounter = _iPackageCounter To _dtvPalletLines.Count - 1
                 'Calculate space available
-                If iAvailable < iLineHeight Then
+                If iAvailable < iLineHeight AndAlso _iPackageCounter > iFirstLine Then
                     _bMoreToCome = True
                     Exit For
                 Else
