@@ -174,8 +174,8 @@ Public Class clsPalletTracking
 
             With typWMS_PalletTracking
 
-                ' Only PalletTransferNo goes through Str2SQL; the numeric fields are concatenated
-                ' as they are.
+                ' Only PalletTransferNo goes through Str2SQL; the numeric fields are concatenated,
+                ' with the quantities written in invariant culture.
                 GetSQL_Insert_WMS_PalletTracking = " INSERT INTO [WMS_PalletTracking] "
                 GetSQL_Insert_WMS_PalletTracking += " ( "
                 GetSQL_Insert_WMS_PalletTracking += "  [ReferenceTypeID] "
@@ -191,9 +191,9 @@ Public Class clsPalletTracking
                 GetSQL_Insert_WMS_PalletTracking += "  " & .ReferenceTypeID
                 GetSQL_Insert_WMS_PalletTracking += ", " & .ReferenceID
                 GetSQL_Insert_WMS_PalletTracking += ", " & .PalletTypeID
-                GetSQL_Insert_WMS_PalletTracking += ", " & .QtyIn
-                GetSQL_Insert_WMS_PalletTracking += ", " & .QtyOut
-                GetSQL_Insert_WMS_PalletTracking += ", " & .QtyExchange
+                GetSQL_Insert_WMS_PalletTracking += ", " & .QtyIn.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                GetSQL_Insert_WMS_PalletTracking += ", " & .QtyOut.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                GetSQL_Insert_WMS_PalletTracking += ", " & .QtyExchange.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 GetSQL_Insert_WMS_PalletTracking += ", " & typConnection.dbcConnector.Str2SQL(.PalletTransferNo)
                 GetSQL_Insert_WMS_PalletTracking += " ) "
 
@@ -222,9 +222,9 @@ Public Class clsPalletTracking
                 GetSQL_Update_WMS_PalletTracking += "  [ReferenceTypeID] = " & .ReferenceTypeID
                 GetSQL_Update_WMS_PalletTracking += ", [ReferenceID] = " & .ReferenceID
                 GetSQL_Update_WMS_PalletTracking += ", [PalletTypeID] = " & .PalletTypeID
-                GetSQL_Update_WMS_PalletTracking += ", [QtyIn] = " & .QtyIn
-                GetSQL_Update_WMS_PalletTracking += ", [QtyOut] = " & .QtyOut
-                GetSQL_Update_WMS_PalletTracking += ", [QtyExchange] = " & .QtyExchange
+                GetSQL_Update_WMS_PalletTracking += ", [QtyIn] = " & .QtyIn.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                GetSQL_Update_WMS_PalletTracking += ", [QtyOut] = " & .QtyOut.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                GetSQL_Update_WMS_PalletTracking += ", [QtyExchange] = " & .QtyExchange.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 GetSQL_Update_WMS_PalletTracking += ", [PalletTransferNo] = " & typConnection.dbcConnector.Str2SQL(.PalletTransferNo)
 
                 GetSQL_Update_WMS_PalletTracking += " WHERE "
