@@ -84,6 +84,7 @@ Public Class clsParamVar
 
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            LoadCachedParameters = New cls_CachedParameters With {.sParamName = sParamName, .LastUpdateCheck = DateTime.Now, .FailedToLoadParam = True}
         End Try
 
     End Function
@@ -186,6 +187,7 @@ Public Class clsParamVar
 
         Try
             If objSearchValue Is Nothing Then Exit Function
+            If bForceReloadParam AndAlso typConnection.dbcConnector IsNot Nothing Then Reset(typConnection, sParamName)
             Dim dbcMain = typConnection.dbcConnector
             Dim tblParams As DataTable
             Dim dvwParams As DataView
@@ -282,6 +284,7 @@ Public Class clsParamVar
                                            Optional bForceReloadParam As Boolean = False,
                                            Optional bActiveOnly As Boolean = False) As Decimal
         Dim dblValue As Decimal
+        If bForceReloadParam AndAlso typConnection.dbcConnector IsNot Nothing Then Reset(typConnection, sParamName)
 
         Try
             If sSearchValue Is Nothing Then Exit Function
@@ -336,6 +339,7 @@ Public Class clsParamVar
                                             Optional bForceReloadParam As Boolean = False,
                                             Optional bActiveOnly As Boolean = False) As Date
         Dim dtValue As Date
+        If bForceReloadParam AndAlso typConnection.dbcConnector IsNot Nothing Then Reset(typConnection, sParamName)
 
         Try
             If sSearchValue Is Nothing Then Exit Function
@@ -428,6 +432,7 @@ Public Class clsParamVar
                                    Optional ByVal eEnumField As ReturnTypes = ReturnTypes.NumField1,
                                    Optional bForceReloadParam As Boolean = False) As Integer
         GetEnum = -9999
+        If bForceReloadParam AndAlso typConnection.dbcConnector IsNot Nothing Then Reset(typConnection, sParamName)
         Try
             Dim tblParams As DataTable
             Dim dvwParams As DataView
@@ -457,6 +462,7 @@ Public Class clsParamVar
                                  Optional ByVal eEnumField As ReturnTypes = ReturnTypes.NumField1,
                                  Optional bForceReloadParam As Boolean = False) As Long
         GetID = 0L
+        If bForceReloadParam AndAlso typConnection.dbcConnector IsNot Nothing Then Reset(typConnection, sParamName)
         Try
             Dim tblParams As DataTable
             Dim dvwParams As DataView
@@ -606,6 +612,7 @@ Public Class clsParamVar
                                       Optional bForceReloadParam As Boolean = False) As DataSet
 
         GetDataset = Nothing
+        If bForceReloadParam AndAlso typConnection.dbcConnector IsNot Nothing Then Reset(typConnection, sParamName)
 
         Try
             Dim tblParams As DataTable
@@ -670,6 +677,7 @@ Public Class clsParamVar
 
         Try
             If objSearchValue Is System.DBNull.Value Then Return Nothing
+            If bForceReloadParam AndAlso typConnection.dbcConnector IsNot Nothing Then Reset(typConnection, sParamName)
             Dim tblParams As DataTable
             Dim dvwParams As DataView
             Dim sCondition As String = ""
@@ -751,6 +759,8 @@ Public Class clsParamVar
 
             Dim dvwRes As DataView
             dvwRes = typConnection.dbcConnector.GetDataView(sSQL)
+            ' A failed query throws, so no name is cached for the ID and the next call asks again.
+            If dvwRes Is Nothing Then Throw typConnection.dbcConnector.GetErrorException
             ' The result is set only when exactly one row comes back. Zero or several rows leave
             ' it unset.
             If Not dvwRes Is Nothing AndAlso dvwRes.Count = 1 Then
@@ -759,6 +769,7 @@ Public Class clsParamVar
 
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            Throw
         End Try
 
     End Function
@@ -802,6 +813,7 @@ Public Class clsParamVar
 
             Dim dvwRes As DataView
             dvwRes = typConnection.dbcConnector.GetDataView(sSQL)
+            If dvwRes Is Nothing Then Throw typConnection.dbcConnector.GetErrorException
             If Not dvwRes Is Nothing AndAlso dvwRes.Count = 1 Then
                 ' Reads the first column by position.
                 LoadParamName = dvwRes(0).Item(0).ToString
@@ -809,6 +821,7 @@ Public Class clsParamVar
 
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            Throw
         End Try
 
     End Function
