@@ -143,6 +143,7 @@ Public Class clsPickFaceReplenishment
                 Next
                 If Not bConsolidateReplenishments Then
                     For Each group As structProductGroup In GetProductGroups(dt)
+                        If Not blnResult Then Exit For
                         If lForFromWarehouseID <= 0 OrElse group.WarehouseID = lForFromWarehouseID Then
                             If lForProductID <= 0 OrElse group.ProductID = lForProductID Then
                                 If lForPrincipalID <= 0 OrElse group.PrincipalID = lForPrincipalID Then
@@ -152,7 +153,7 @@ Public Class clsPickFaceReplenishment
 
                                     Dim typReplenishment As cls_StockMovement = GetNewReplenishmentStockMovement(typConnection, group.PrincipalID, group.WarehouseID, group.WarehouseID, $"Product Auto Pick Location Replenishment {group.ProductCode}", 0)
                                     For Each aRow As DataRow In dt.Rows
-                                        If typReplenishment.PriorityOption = 0 Then
+                                        If typReplenishment.PriorityOption = 0 AndAlso aRow("PrincipalID") = group.PrincipalID AndAlso aRow("ProductID") = group.ProductID AndAlso aRow("WarehouseID") = group.WarehouseID Then
                                             typReplenishment.PriorityOption = aRow("PriorityOption")
                                         End If
                                         If aRow("PrincipalID") = group.PrincipalID And aRow("ProductID") = group.ProductID And aRow("WarehouseID") = group.WarehouseID Then
@@ -221,11 +222,13 @@ Public Class clsPickFaceReplenishment
                     Next
                 Else
                     For Each group As structPriorityGroup In GetPriorityGroups(dt)
+                        If Not blnResult Then Exit For
                         If lForFromWarehouseID <= 0 OrElse group.WarehouseID = lForFromWarehouseID Then
                             If lForPrincipalID <= 0 OrElse group.PrincipalID = lForPrincipalID Then
                                 ' A positive iPriority replaces the computed priority only when it
                                 ' is smaller. Example: iPriority 1 turns a group computed as 2
                                 ' into 1, while iPriority 3 leaves it at 2.
+                                Dim iGroupPriorityOption As Integer = group.PriorityOption
                                 If iPriority < group.PriorityOption AndAlso iPriority > 0 Then
                                     'Bypass the system prioritization
                                     group.PriorityOption = iPriority
@@ -253,7 +256,7 @@ Public Class clsPickFaceReplenishment
                                 Dim lProductID As Long = 0
                                 Dim strBins As String = ""
                                 For Each aRow As DataRow In dt.Rows
-                                    If aRow("PrincipalID") = group.PrincipalID And aRow("WarehouseID") = group.WarehouseID And aRow("PriorityOption") = group.PriorityOption Then
+                                    If aRow("PrincipalID") = group.PrincipalID And aRow("WarehouseID") = group.WarehouseID And aRow("PriorityOption") = iGroupPriorityOption Then
                                         lUOMID = lReplenishmentUOMID
                                         lProductID = aRow("ProductID")
                                         Dim lID As Long = aRow("ID")
@@ -567,7 +570,8 @@ Public Class clsPickFaceReplenishment
                             decTotalSOHUOMStock += decStockOnHand
                             blnDoSOHUOMReplenishmentLine = True
                         End If
-                        decRequiredQtyConv = clsUnitOfMeasure.GetFromStockOnHandUOMQty(typLine.UOMID, decRequiredQty, typConnection)
+                        decRequiredQtyConv = Math.Floor(clsUnitOfMeasure.GetFromStockOnHandUOMQty(typLine.UOMID, decRequiredQty, typConnection))
+                        If decRequiredQtyConv <= 0 Then Exit For
                     End If
 
                 End If
