@@ -130,7 +130,7 @@ Public Class clsPickJob
             ' transactions from the pick's lines.
             If bResult Then bResult = clsPickJobLine.SavePickJobLines(typMFG_PickJob, typConnection, bIsIssue)
             If bResult And bIsIssue Then bResult = IssueStock(typMFG_PickJob, bAllowNegative, typConnection)
-            If bResult And bIsIssue Then UpdateJob(typMFG_PickJob, bIsIssue, False, typConnection)
+            If bResult And bIsIssue Then bResult = UpdateJob(typMFG_PickJob, bIsIssue, False, typConnection)
             If bResult Then bResult = clsJobProcess.UpdateMFG_JobProcessBinID(typMFG_PickJob.JobID, typConnection, 0, 0, 0, 0)
 
             If bResult Then bResult = _dbcConnector.CommitTransaction()
@@ -185,7 +185,7 @@ Public Class clsPickJob
             If bResult Then typMFG_PickJob.ID = _dbcConnector.Identity
             If bResult Then bResult = clsPickJobLine.SavePickJobLines(typMFG_PickJob, typConnection, bIsIssue)
             If bResult And bIsIssue Then bResult = IssueStock(typMFG_PickJob, bAllowNegative, typConnection)
-            If bResult Then UpdateJob(typMFG_PickJob, bIsIssue, False, typConnection)
+            If bResult Then bResult = UpdateJob(typMFG_PickJob, bIsIssue, False, typConnection)
             If bResult Then bResult = clsJobProcess.UpdateMFG_JobProcessBinID(typMFG_PickJob.JobID, typConnection, 0, 0, 0, 0)
 
             If bResult Then bResult = _dbcConnector.CommitTransaction()
@@ -246,7 +246,7 @@ Public Class clsPickJob
                 sInsertSQL += ", " & .LastUserID
                 sInsertSQL += ", " & .WarehouseID
                 sInsertSQL += ", " & .StatusID
-                sInsertSQL += ", " & .PickQty
+                sInsertSQL += ", " & .PickQty.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sInsertSQL += ", " & CType(.OutstandingFlag, Integer)
                 sInsertSQL += " ) "
 
@@ -286,7 +286,7 @@ Public Class clsPickJob
                 sUpdateSQL += ", [LastUserID] = " & .LastUserID
                 sUpdateSQL += ", [WarehouseID] = " & .WarehouseID
                 sUpdateSQL += ", [StatusID] = " & .StatusID
-                sUpdateSQL += ", [PickQty] = " & .PickQty
+                sUpdateSQL += ", [PickQty] = " & .PickQty.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sUpdateSQL += ", [OutstandingFlag] = " & CType(.OutstandingFlag, Integer)
 
                 sUpdateSQL += " WHERE "
@@ -485,14 +485,14 @@ Public Class clsPickJob
                 If bIsReverse Then
                     ' Multiplying by -1 turns the same PickedQty + expression into a
                     ' subtraction.
-                    sSQL &= ", PickedQty = PickedQty + " & typPickJob.PickQty * -1
+                    sSQL &= ", PickedQty = PickedQty + " & (typPickJob.PickQty * -1).ToString(System.Globalization.CultureInfo.InvariantCulture)
                 End If
                 sSQL &= " WHERE ID = " & typPickJob.JobID
 
             Else
 
                 '2. Reset PickedJobID field and update PickedQty and UsedQty
-                sSQL = "UPDATE MFG_Job SET ActivePickJobID = 0, PickedQty = PickedQty + " & typPickJob.PickQty
+                sSQL = "UPDATE MFG_Job SET ActivePickJobID = 0, PickedQty = PickedQty + " & typPickJob.PickQty.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL &= " WHERE ID = " & typPickJob.JobID
 
             End If
@@ -520,6 +520,7 @@ Public Class clsPickJob
 
                         If bResult = False Then Exit For
                     Next
+                    If bResult = False Then Exit For
 
                     'If part is memo or service, create JobPartUsed directly
                     If typPickJob.PickJobLines(iLine)._ProductNonInv = YesNoType.Yes Then
@@ -724,7 +725,7 @@ Public Class clsPickJob
                 Next
                 sSQL = clsStockTransaction.SaveStocktransactions(typStockTransactions, typConnection)
                 bResult = _dbcConnector.ExecTransaction(sSQL)
-                If bResult Then clsProductWarehouseBatchBin.UpdateStockLevels(typStockTransactions, typConnection, False, False, False)
+                If bResult Then bResult = clsProductWarehouseBatchBin.UpdateStockLevels(typStockTransactions, typConnection, False, False, False)
             End If
 
             'Update reservations 
