@@ -95,14 +95,14 @@ Public Class clsPickJobBatchBin
 				sSQLCommand += ", " & .PickJobLineID 
 				sSQLCommand += ", " & .ProductID 
 				' Text and dates go through the connector's SQL formatters. Numeric fields are
-				' concatenated as they are.
+				' concatenated, the quantities in invariant culture.
 				sSQLCommand += ", " & typConnection.dbcConnector.Str2SQL(.SerialBatch)
 				sSQLCommand += ", " & .GradeID 
 				sSQLCommand += ", " & typConnection.dbcConnector.Date2SQL(.UseByDate)
 				sSQLCommand += ", " & typConnection.dbcConnector.Date2SQL(.MfgDate)
 				sSQLCommand += ", " & .BinLocationID 
-				sSQLCommand += ", " & .Quantity 
-				sSQLCommand += ", " & .SOHQuantity 
+				sSQLCommand += ", " & .Quantity.ToString(System.Globalization.CultureInfo.InvariantCulture)
+				sSQLCommand += ", " & .SOHQuantity.ToString(System.Globalization.CultureInfo.InvariantCulture)
 				sSQLCommand += ", " & .ProdWHBatchBinID 
 				sSQLCommand += " ) "
 			End With
@@ -134,8 +134,8 @@ Public Class clsPickJobBatchBin
 				sSQLCommand += ", [UseByDate] = " & typConnection.dbcConnector.Date2SQL(.UseByDate)
 				sSQLCommand += ", [MfgDate] = " & typConnection.dbcConnector.Date2SQL(.MfgDate)
 				sSQLCommand += ", [BinLocationID] = " & .BinLocationID 
-				sSQLCommand += ", [Quantity] = " & .Quantity 
-				sSQLCommand += ", [SOHQuantity] = " & .SOHQuantity 
+				sSQLCommand += ", [Quantity] = " & .Quantity.ToString(System.Globalization.CultureInfo.InvariantCulture)
+				sSQLCommand += ", [SOHQuantity] = " & .SOHQuantity.ToString(System.Globalization.CultureInfo.InvariantCulture)
 				sSQLCommand += ", [ProdWHBatchBinID] = " & .ProdWHBatchBinID 
 				sSQLCommand += " WHERE "
 				sSQLCommand += " [ID] "
@@ -415,7 +415,7 @@ End Function
 					' Converts the line's unit quantity to the stock-on-hand unit before reserving
 					' it. For example, 3 at a conversion of 12 reserves 36.
 					dBaseQuantity = dUOMQuantity * typPickJobLine._UOMConvQty
-					.SOHQuantity = CDbl(dUOMQuantity)
+					.SOHQuantity = CDbl(dBaseQuantity)
 					' Adds one statement per batch-bin line. A line with no batch-bin lines yields
 					' an empty string.
 					sSQL += clsProductWarehouseBatchBin.GetSQL_IncreaseAmounts(CDbl(dBaseQuantity), 0, lProdWHBatchBinID, typConnection)

@@ -385,6 +385,20 @@ Public Class ManufacturingTests
     End Sub
 
     <Fact>
+    Public Sub PickJobBatchBins_SavedUnderACommaDecimalCulture_KeepTheirFractionalQuantities()
+        ' Line 5 of pick 7 takes 1.5 legs from one bin and 1 from another.
+        Dim lstBins As List(Of cls_MFG_PickJobBatchBin) = {1.5, 1}.Select(Function(dQty) New cls_MFG_PickJobBatchBin With {.PickJobID = 7, .PickJobLineID = 5, .ProductID = 3, .Quantity = dQty, .SOHQuantity = dQty}).ToList
+        Dim culSaved As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.True(DBStructure.clsPickJobBatchBin.SavePickJobBatchBins(lstBins, gtypConnection), "" & gtypConnection.dbcConnector.GetErrorException?.Message)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culSaved
+        End Try
+        Assert.Equal({"1.5 1.5", "1 1"}, ReadLines("SELECT [Quantity], [SOHQuantity] FROM [MFG_PickJobBatchBin] ORDER BY [ID]", " "))
+    End Sub
+
+    <Fact>
     Public Sub JobPartsUsed_NotPicked_AreTakenFromTheFirstBinAndThenTheNext()
         With gtypConnection.dbcConnector
             Dim lLeg As Long = AddProduct("LEG", False)
