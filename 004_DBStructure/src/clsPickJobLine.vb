@@ -133,8 +133,8 @@ Public Class clsPickJobLine
                 sSQL += ", " & .PickJobID
                 sSQL += ", " & .ProductID
                 sSQL += ", " & .ProductUOMID
-                sSQL += ", " & .Quantity
-                sSQL += ", " & .SOHQuantity
+                sSQL += ", " & .Quantity.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL += ", " & .SOHQuantity.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL += " ) "
             End With
         Catch ex As Exception
@@ -159,8 +159,8 @@ Public Class clsPickJobLine
                 sSQL += ", [PickJobID] = " & .PickJobID
                 sSQL += ", [ProductID] = " & .ProductID
                 sSQL += ", [ProductUOMID] = " & .ProductUOMID
-                sSQL += ", [Quantity] = " & .Quantity
-                sSQL += ", [SOHQuantity] = " & .SOHQuantity
+                sSQL += ", [Quantity] = " & .Quantity.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL += ", [SOHQuantity] = " & .SOHQuantity.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL += " WHERE "
                 sSQL += " [ID] "
                 sSQL += " = "
@@ -325,9 +325,9 @@ Public Class clsPickJobLine
                             typConnection.chlHandler.Msg_Handler(sMessage, MsgBoxStyle.Exclamation, 0)
                             typConnection.chlHandler.LogError("clsPickJobLine.ReduceCommittments", sMessage)
                         End If
-                        decQty = .Quantity
+                        decQty = .SOHQuantity
                     End If
-                    sSQL = "UPDATE WMS_ProdWH SET MFGCommittedQty = MFGCommittedQty - " & decQty
+                    sSQL = "UPDATE WMS_ProdWH SET MFGCommittedQty = MFGCommittedQty - " & decQty.ToString(System.Globalization.CultureInfo.InvariantCulture)
                     sSQL &= " FROM WMS_ProdWH "
                     sSQL &= " WHERE WarehouseID = " & typPickJob.WarehouseID
                     sSQL &= " AND ProductID = " & .ProductID
@@ -342,9 +342,10 @@ Public Class clsPickJobLine
             Next
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            bResult = False
         End Try
-        ' With no lines, bResult stays False and the job reports failure. After an exception, the
-        ' last statement's result is returned.
+        ' With no lines, bResult stays False and the job reports failure. After an exception,
+        ' False is returned.
         Return bResult
     End Function
 
@@ -410,14 +411,19 @@ Public Class clsPickJobLine
                                     decUOMConvQty = dtvUOM(j)("UOMConvQty")
 
                                     ' When ConversionQty is zero the division is skipped, and the
-                                    ' row receives the per-UOM figures computed last, which may
-                                    ' belong to an earlier UOM or product.
+                                    ' row's per-UOM figures are set to zero.
                                     If decUOMConvQty <> 0 Then
                                         decAvailQtyPUOM = decAvailQty / decUOMConvQty
                                         decStockCommittedQtyPUOM = decStockCommittedQty / decUOMConvQty
                                         decStockSOHQtyPUOM = decStockSOHQty / decUOMConvQty
                                         decStockOnOrderQtyPUOM = decStockOnOrderQty / decUOMConvQty
                                         decStocktakeQtyPUOM = decStocktakeQty / decUOMConvQty
+                                    Else
+                                        decAvailQtyPUOM = 0
+                                        decStockCommittedQtyPUOM = 0
+                                        decStockSOHQtyPUOM = 0
+                                        decStockOnOrderQtyPUOM = 0
+                                        decStocktakeQtyPUOM = 0
                                     End If
                                 End If
                                 dtvUOM(j)("AvailQty") = decAvailQtyPUOM
