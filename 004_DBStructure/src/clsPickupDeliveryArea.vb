@@ -25,10 +25,10 @@ Public Class clsPickupDeliveryArea
             Select Case tfetType
                 Case LANTAVIA.Enums.TrueFalseErrorType.FunctionFailure
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, VB.MsgBoxStyle.Critical)
-                    Exit Function
+                    Return typPickupDeliveryArea
                 Case LANTAVIA.Enums.TrueFalseErrorType.True
                     'problem!
-                    Exit Function
+                    Return typPickupDeliveryArea
             End Select
             typDataRow = dstDataset.Tables(0).Rows(lRow)
             ' For each column in datarow
@@ -309,10 +309,10 @@ Public Class clsPickupDeliveryArea
             Select Case tfetType
                 Case LANTAVIA.Enums.TrueFalseErrorType.FunctionFailure
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, VB.MsgBoxStyle.Critical)
-                    Exit Function
+                    Return typPickupDeliveryArea
                 Case LANTAVIA.Enums.TrueFalseErrorType.True
                     'problem!
-                    Exit Function
+                    Return typPickupDeliveryArea
             End Select
             typPickupDeliveryArea = Populate_PickupDeliveryArea(dstDataSet, typConnection)
         Catch ex As Exception
@@ -493,10 +493,10 @@ Public Class clsPickupDeliveryArea
             Select Case tfetType
                 Case LANTAVIA.Enums.TrueFalseErrorType.FunctionFailure
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, VB.MsgBoxStyle.Critical)
-                    Exit Function
+                    Return typPickupDeliveryArea
                 Case LANTAVIA.Enums.TrueFalseErrorType.True
                     'problem!
-                    Exit Function
+                    Return typPickupDeliveryArea
             End Select
             typPickupDeliveryArea = Populate_PickupDeliveryArea(dstDataSet, typConnection)
         Catch ex As Exception

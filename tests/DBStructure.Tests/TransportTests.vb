@@ -332,6 +332,14 @@ Public Class TransportTests
     End Sub
 
     <Fact>
+    Public Sub PickupDeliveryArea_OfACodeNotYetUsed_IsANewArea_SoAnImportCanCreateIt()
+        StartOnNewDatabase("TransportAreaTest")
+        ' The import's check before it creates an area for a code it meets.
+        Assert.Equal(0L, clsPickupDeliveryArea.GetPickupDeliveryArea("WHERE Code = " & gtypConnection.dbcConnector.Str2SQL("NEW1"), gtypConnection).ID)
+        Assert.Equal("", gchlHandler.GetMessageHistory())
+    End Sub
+
+    <Fact>
     Public Sub CarrierWhosePostageIsPaid_IsReadBackSo()
         StartOnNewDatabase("TransportCarrierTest")
         Dim lSubcontractorID As Long = SetUpCustomerAndCarrier()
