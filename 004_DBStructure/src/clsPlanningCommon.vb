@@ -446,13 +446,22 @@ Public Class clsPlanningCommon
                                         bUpdate = clsBatchCardPlan.UpdateVALLATRO_BatchCardPlan(lstBCPs(i), typConnection)
                                     End If
                                 Else 'we continue to minus all quantities
-                                    ' Otherwise the whole planned quantity of this row, not just
-                                    ' its remaining part, is taken off what is left and the row is
-                                    ' deleted. Rows with nothing remaining are skipped.
+                                    ' Otherwise this row's remaining part is taken off what is
+                                    ' left and off the row, whose duration is scaled by the share
+                                    ' kept. A row reaching zero is deleted. Rows with nothing
+                                    ' remaining are skipped.
                                     If lstBCPCopy(i).Quantity > 0 Then
-                                        decCurrACtualQty -= lstBCPs(i).Quantity
-                                        lstBCPs(i).Quantity = 0
-                                        bUpdate = clsBatchCardPlan.Delete_VALLATRO_BatchCardPlan(lstBCPs(i), typConnection)
+                                        decCurrACtualQty -= lstBCPCopy(i).Quantity
+                                        'calculate the new duration
+                                        If lstBCPs(i).Quantity > 0 Then
+                                            lstBCPs(i).DurationHours *= (lstBCPs(i).Quantity - lstBCPCopy(i).Quantity) / lstBCPs(i).Quantity
+                                        End If
+                                        lstBCPs(i).Quantity -= lstBCPCopy(i).Quantity
+                                        If lstBCPs(i).Quantity <= 0 Then
+                                            bUpdate = clsBatchCardPlan.Delete_VALLATRO_BatchCardPlan(lstBCPs(i), typConnection)
+                                        Else
+                                            bUpdate = clsBatchCardPlan.UpdateVALLATRO_BatchCardPlan(lstBCPs(i), typConnection)
+                                        End If
                                     End If
                                 End If
                             Next
