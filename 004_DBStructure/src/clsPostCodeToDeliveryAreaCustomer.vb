@@ -140,6 +140,7 @@ Public Class clsPostCodeToDeliveryAreaCustomer
             ' A Nothing list means there is nothing to save. No delete is run, so existing rows
             ' stay as they are.
             If typPostCodeToDeliveryArea.lstPostCodeToDeliveryAreaCustomer Is Nothing Then
+                If Not bWithinTransaction Then typConnection.dbcConnector.RollbackTransaction()
                 Return True 'No Data to Save
             End If
 
@@ -188,7 +189,7 @@ Public Class clsPostCodeToDeliveryAreaCustomer
 
             strSQL = strSQL & " AND ID NOT IN (" & strIDs & ")"
 
-            blnSuccess = typConnection.dbcConnector.ExecTransaction(strSQL)
+            If blnSuccess Then blnSuccess = typConnection.dbcConnector.ExecTransaction(strSQL)
 
             If Not bWithinTransaction Then
                 If blnSuccess Then blnSuccess = typConnection.dbcConnector.CommitTransaction()
@@ -198,6 +199,7 @@ Public Class clsPostCodeToDeliveryAreaCustomer
             Return blnSuccess
 
         Catch ex As Exception
+            If Not bWithinTransaction Then typConnection.dbcConnector.RollbackTransaction()
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
             Return False
         End Try
@@ -299,11 +301,10 @@ Public Class clsPostCodeToDeliveryAreaCustomer
                 strSQL = strSQL & " [ID] "
                 strSQL = strSQL & " = "
                 strSQL = strSQL & .ID
-                ' The row is only written when postcode, customer or area differs. A change to
-                ' CustomerGroupID alone leaves the row, its DateUpdated and its UpdatedByID
-                ' unchanged.
+                ' The row is only written when postcode, customer, area or group differs.
                 strSQL = strSQL & " AND (PostCodeToDeliveryAreaID <> " & .PostCodeToDeliveryAreaID
                 strSQL = strSQL & " OR CustomerID <> " & .CustomerID
+                strSQL = strSQL & " OR CustomerGroupID <> " & .CustomerGroupID
                 strSQL = strSQL & " OR PickupDeliveryAreaID <> " & .PickupDeliveryAreaID & ")"
             End With
         Catch ex As Exception
