@@ -89,6 +89,7 @@ Public Class clsPreDeliveryConfirmation
             UpdateTMS_PreDeliveryConfirmation = typConnection.dbcConnector.ExecTransaction(sSQL)
 
             For Each Line In typTMS_PreDeliveryConfirmation.Lines
+                If Not UpdateTMS_PreDeliveryConfirmation Then Exit For
                 ' The header ID is copied onto each line first, so a newly inserted line links to
                 ' this header.
                 Line.PreDeliveryConfirmationID = typTMS_PreDeliveryConfirmation.ID
@@ -341,6 +342,7 @@ Public Class clsPreDeliveryConfirmation
 
             For Each line In typTMS_PreDeliveryConfirmation.Lines
 
+                If Not RemoveInvalidFromManifest Then Exit For
                 If line._RemoveFromManifest Then
 
                     'deleting every from invalid list from the manifest:
@@ -454,7 +456,7 @@ Public Class clsPreDeliveryConfirmation
 
             ' The date statements are collected during the loop and run as one batch here, inside
             ' the same transaction as the removals.
-            If sSQLConsignment <> "" Then RemoveInvalidFromManifest = typConnection.dbcConnector.ExecTransaction(sSQLConsignment)
+            If RemoveInvalidFromManifest AndAlso sSQLConsignment <> "" Then RemoveInvalidFromManifest = typConnection.dbcConnector.ExecTransaction(sSQLConsignment)
 
             ' Commits only when every step succeeded. Otherwise it rolls back, reports the
             ' connector's error and then clears it.
@@ -466,6 +468,7 @@ Public Class clsPreDeliveryConfirmation
             End If
 
         Catch ex As Exception
+            typConnection.dbcConnector.RollbackTransaction()
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
     End Function
@@ -544,6 +547,7 @@ Public Class clsPreDeliveryConfirmation
 
             ' On this path every line is inserted as new, whatever its ID.
             For Each Line In typTMS_PreDeliveryConfirmation.Lines
+                If Not InsertOrUpdate_PreDeliveryConfirmation Then Exit For
                 Line.PreDeliveryConfirmationID = typTMS_PreDeliveryConfirmation.ID
                 InsertOrUpdate_PreDeliveryConfirmation = clsPreDeliveryConfirmationLine.InsertTMS_PreDeliveryConfirmationLine(Line, typConnection, True)
                 If InsertOrUpdate_PreDeliveryConfirmation Then InsertOrUpdate_PreDeliveryConfirmation = UpdateInstructions(Line, typConnection)
