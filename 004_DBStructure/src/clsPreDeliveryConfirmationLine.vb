@@ -213,8 +213,8 @@ Public Class clsPreDeliveryConfirmationLine
         Try
 
             With typTMS_PreDeliveryConfirmationLine
-                ' Every column is rewritten. DateCreated is always set to the server's GETDATE()
-                ' and CreatedByID to the current handler user, whatever the entity holds.
+                ' Every column is rewritten except DateCreated and CreatedByID, which keep the
+                ' values stored when the row was inserted, whatever the entity holds.
                 sSQL = " UPDATE [TMS_PreDeliveryConfirmationLine] "
                 sSQL += " SET "
                 sSQL += "  [PreDeliveryConfirmationID] = " & CStr(.PreDeliveryConfirmationID)
@@ -224,8 +224,6 @@ Public Class clsPreDeliveryConfirmationLine
                 sSQL += ", [AttemptNumber] = " & CStr(.AttemptNumber)
                 sSQL += ", [Notes] = " & typConnection.dbcConnector.Str2SQL(.Notes)
                 sSQL += ", [ConfirmedDeliveryDate] = " & typConnection.dbcConnector.Date2SQL(.ConfirmedDeliveryDate)
-                sSQL += ", [DateCreated] = GETDATE() "
-                sSQL += ", [CreatedByID] = " & typConnection.chlHandler.UserID
                 sSQL += " WHERE "
                 sSQL += " [ID] "
                 sSQL += " = "
