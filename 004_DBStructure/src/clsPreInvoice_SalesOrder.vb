@@ -284,6 +284,7 @@ Public Class clsPreInvoice_SalesOrder
         Dim typSOLine As cls_SalesOrderLine
         Dim typBD As cls_SalesOrderBatchDetail
         Dim dvBatches As DataView
+        Dim bTxnOpen As Boolean = False
 
         Try
 
@@ -340,6 +341,7 @@ Public Class clsPreInvoice_SalesOrder
                 If Not typConnection.dbcConnector.BeginTransaction() Then
                     Return False
                 End If
+                bTxnOpen = True
             End If
 
             ' A reserved pro-forma header row is reused: its ID and number are kept, it moves to
@@ -463,6 +465,7 @@ Public Class clsPreInvoice_SalesOrder
 
             'If everything OK, reserve the invoice number and then the invoice is visible to user.
             If Not bFromTransaction Then
+                bTxnOpen = False
                 If bOK Then
                     bOK = typConnection.dbcConnector.CommitTransaction()
                 End If
@@ -474,6 +477,9 @@ Public Class clsPreInvoice_SalesOrder
             End If
 
         Catch ex As Exception
+            If bTxnOpen Then
+                typConnection.dbcConnector.RollbackTransaction()
+            End If
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
             bOK = False
         End Try
