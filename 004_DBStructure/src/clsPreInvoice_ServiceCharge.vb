@@ -169,7 +169,8 @@ Public Class clsPreInvoice_ServiceCharge
             sSql += " LEFT JOIN Param AS P_ChargeType ON P_ChargeType.ID = WMS_ServiceChargeLine.ChargeTypeID " & vbCrLf
             sSql += " WHERE WMS_ServiceChargeLine.ServiceChargeID = " & lServiceChargeID & vbCrLf
         Catch ex As Exception
-            sSql = "EXEC LogCriticalError '" & MethodBase.GetCurrentMethod().Name & "'"
+            sSql = "EXEC LogCriticalError '" & MethodBase.GetCurrentMethod().Name & "'" & vbCrLf
+            sSql += " RAISERROR ('" & MethodBase.GetCurrentMethod().Name & "', 16, 1)" & vbCrLf
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try
         Return sSql
@@ -340,7 +341,7 @@ Public Class clsPreInvoice_ServiceCharge
                 ._DocumentID(._DocumentID.Length - 1) = lServiceChargeID
 
                 .TotalAmount += .InvoiceLines(.InvoiceLines.Length - 1).Amount
-                .SubTotal += .InvoiceLines(.InvoiceLines.Length - 1).NumField2
+                .SubTotal += .InvoiceLines(.InvoiceLines.Length - 1).NumField4
                 .TotalTax += .InvoiceLines(.InvoiceLines.Length - 1).NumField3
                 .TotalExtras += .InvoiceLines(.InvoiceLines.Length - 1).NumField4
 

@@ -216,6 +216,23 @@ Public Class FinanceTests
     End Sub
 
     <Fact>
+    Public Sub ServiceCharge_AddedToAConsolidatedPreInvoice_AddsItsSubTotalTaxAndTotalToTheHeader()
+        StartWithNewDatabase("FinancePreInvoiceTest")
+        DBStructure.clsWMS_Variables.Initialise(gtypConnection)
+        ' A charge ready for invoice of 100 plus 10 tax, its lines of 40 and 60.
+        Dim lChargeID As Long = Insert("INSERT INTO [WMS_ServiceCharge] ([ServiceChargeNo], [StatusID], [SubTotal], [Tax], [ChargeTotal]) VALUES ('SC1', @Status, 100, 10, 110)",
+                                       New Hashtable From {{"@Status", DBStructure.clsWMS_Variables._lServChargeFinStatusID_ReadyForInvoice}})
+        For Each dTotal As Double In {40, 60}
+            Insert("INSERT INTO [WMS_ServiceChargeLine] ([ServiceChargeID], [LineTotal]) VALUES (@ChargeID, @Total)", New Hashtable From {{"@ChargeID", lChargeID}, {"@Total", dTotal}})
+        Next
+
+        Dim typInvoice As New cls_FMS_PreInvoiceHeader
+        Dim dtvCharges As DataView = gtypConnection.dbcConnector.GetDataView("SELECT [ID] FROM [WMS_ServiceCharge]")
+        Assert.True(DBStructure.clsPreInvoice_ServiceCharge.SetPreInvoice_Consolidated(Nothing, typInvoice, dtvCharges, 0, gtypConnection), gchlHandler.GetMessageHistory())
+        Assert.Equal({100D, 10D, 110D}, {CDec(typInvoice.SubTotal), CDec(typInvoice.TotalTax), CDec(typInvoice.TotalAmount)})
+    End Sub
+
+    <Fact>
     Public Sub CreditorInvoice_IsEnteredWithItsNumber_AndPostedToTheCreditor()
         StartWithNewDatabase("FinanceCreditorInvoiceTest")
         Dim lCreditorID As Long = AddCreditor("S100", "Fuel Supplies")
