@@ -917,7 +917,7 @@ Public Class clsPricing
                         typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, .GetErrorException, MsgBoxStyle.Critical)
                     Case TrueFalseErrorType.False
                         'Get the EntityID and exit 
-                        GetPricingHeaderID = dtsDataset.Tables(0).Rows(0)("ID")
+                        GetPricingHeaderID = dtsDataset.Tables(0).Rows(0)("PricingHeaderID")
                     Case TrueFalseErrorType.True
                         'Nop, so nop
                 End Select
