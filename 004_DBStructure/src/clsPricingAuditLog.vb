@@ -41,9 +41,11 @@ Public Class clsPricingAuditLog
             typPricingAuditLog.SourcePCName = .Item("SourcePCName").ToString
             typPricingAuditLog.LangID = CType(.Item("LangID"), Long)
             typPricingAuditLog.Description = .Item("Description").ToString
-            ' The row must also carry a UserName column; the select built by
+            ' UserName is read only when the row carries that column; the select built by
             ' GetSQL_PricingAuditLog does not include it.
-            typPricingAuditLog._UserName = .Item("UserName").ToString
+            If .Table.Columns.Contains("UserName") Then
+              typPricingAuditLog._UserName = .Item("UserName").ToString
+            End If
           End With
 
         Case LANTAVIA.Enums.TrueFalseErrorType.ErrorCondition
@@ -414,11 +416,12 @@ Public Class clsPricingAuditLog
 	  End If
 
 	  Dim typPricingAuditLog As New LANTAVIAEntities.cls_PricingAuditLog
-	  Dim frmPricingAuditLog As New frmPricingAuditLogDialogue(_typConnection)
-	  ' The focused row's data source index is used as the row number in the underlying table.
-	  typPricingAuditLog = Populate_PricingAuditLog(dvList.Table.DataSet, _typConnection, selectedIndex)
-	  frmPricingAuditLog.PricingAuditLog = typPricingAuditLog
-	  frmPricingAuditLog.ShowDialog()
+	  Using frmPricingAuditLog As New frmPricingAuditLogDialogue(_typConnection)
+		' The focused row's data source index is used as the row number in the underlying table.
+		typPricingAuditLog = Populate_PricingAuditLog(dvList.Table.DataSet, _typConnection, selectedIndex)
+		frmPricingAuditLog.PricingAuditLog = typPricingAuditLog
+		frmPricingAuditLog.ShowDialog()
+	  End Using
 
 	Catch ex As Exception
 	  _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
