@@ -256,7 +256,7 @@ Public Class clsPrintCashReceipt : Implements IDisposable
                 ' after the last load.
                 _hstPrintFormats = LoadFormats("CASH_RECEIPT_PRINT_FORMAT", _dteLastUpdated, _lCurrentLanguageID)
                 _sReprint = _typConnection.prmParameters.GetParamID("TRANSLATIONS", SearchParam_Types.CODE, "Reprint", SearchParam_SortByTypes.CODE)
-                _sChequeNo = _typConnection.prmParameters.GetParamID("TRANSLATIONS", SearchParam_Types.CODE, "Cheque No", SearchParam_SortByTypes.CODE)
+                _sChequeNo = _typConnection.prmParameters.GetParamClass("TRANSLATIONS", _typConnection.prmParameters.GetParamID("TRANSLATIONS", SearchParam_Types.CODE, "Cheque No", SearchParam_SortByTypes.CODE)).Description
             ElseIf clsCommonFunctions.IsUpdatedSince(_dteLastUpdated, "CASH_RECEIPT_PRINT_FORMAT", typConnection) Then
                 _hstPrintFormats = LoadFormats("CASH_RECEIPT_PRINT_FORMAT", _dteLastUpdated, _lCurrentLanguageID)
             End If
@@ -282,7 +282,7 @@ Public Class clsPrintCashReceipt : Implements IDisposable
     ''' </summary>
     Public Function PrintDocument(ByVal bPreview As Boolean, Optional ByVal pstPrinterSettings As PrinterSettings = Nothing, Optional sPDFPath As String = "") As String()
         Try
-            Dim iHeadHeight, iFootHeight As Integer
+            Dim iHeadHeight, iFootHeight, iPageFootHeight As Integer
             Dim iLineHeight As Integer
             Dim sHeader As String = ""
 
@@ -298,7 +298,7 @@ Public Class clsPrintCashReceipt : Implements IDisposable
 
             ' Only the height is used here; the text is thrown away. _bMoreToCome is still False
             ' at this point, so the first page reserves room for the document footer. After that,
-            ' iFootHeight holds whatever the footer appended in the previous pass reported.
+            ' iFootHeight keeps the larger of that and each footer appended since.
             GetFooter(iFootHeight)
 
             _bMoreToCome = True
@@ -341,9 +341,10 @@ Public Class clsPrintCashReceipt : Implements IDisposable
                     _iCurrPageHeight += iLineHeight
                     iLineHeight = 0
                 End If
-                ' This call also updates iFootHeight, which is what the next pass reserves for its
-                ' footer.
-                _stbCurrentPage.Append(GetFooter(iFootHeight))
+                ' The next pass reserves the larger of this footer's height and the reserve so far,
+                ' so the last page leaves room for the document footer.
+                _stbCurrentPage.Append(GetFooter(iPageFootHeight))
+                iFootHeight = Math.Max(iFootHeight, iPageFootHeight)
             End While
             ReDim Preserve _sPages(_sPages.Length)
             _sPages(_sPages.Length - 1) = _stbCurrentPage.ToString
@@ -361,7 +362,7 @@ Public Class clsPrintCashReceipt : Implements IDisposable
             Next
 
             'Retrieve all the images used within the print
-            clsPrinting.GetPrintingImages(_stbCurrentPage.ToString, _hstImages, _typConnection)
+            clsPrinting.GetPrintingImages(String.Join("", _sPages), _hstImages, _typConnection)
 
             'Make multiple copies where required
             MakeMultipleCopies()
@@ -933,7 +934,7 @@ Public Class clsPrintCashReceipt : Implements IDisposable
                     'Print the detail line
                     stbPart.Append(sWTLineDetail)
                     clsCommonFunctions.SetXMLPosition(stbPart, "LineYPlus", iTempPageHeight, _typConnection)
-                    stbPart.Replace("%LineY1%", iWTLineDetailHeight)
+                    stbPart.Replace("%LineY1%", iTempPageHeight)
 
                     stbPart.Replace("%TaxCode%", HttpUtility.HtmlEncode(._TaxCode))
                     stbPart.Replace("%TaxDesc%", HttpUtility.HtmlEncode(._TaxDesc))
