@@ -73,7 +73,7 @@ Public Class clsPrintManifest
             Return _bShowPrintManifestConsignment
         End Get
         Set(ByVal value As Boolean)
-            _bPrintManifestConsignment = value
+            _bShowPrintManifestConsignment = value
         End Set
     End Property
 
@@ -95,7 +95,7 @@ Public Class clsPrintManifest
             Return _bShowPrintClientInvoice
         End Get
         Set(ByVal value As Boolean)
-            _bPrintClientInvoice = value
+            _bShowPrintClientInvoice = value
         End Set
     End Property
 
@@ -119,7 +119,7 @@ Public Class clsPrintManifest
             Return _bShowPrintPickSlip
         End Get
         Set(ByVal value As Boolean)
-            _bPrintClientInvoice = value
+            _bShowPrintPickSlip = value
         End Set
     End Property
 
@@ -553,7 +553,7 @@ Public Class clsPrintManifest
                 dLineHeight = Math.Max(cHeights, Math.Max(dLine1Column2Height, dLine1Column3Height))
 
                 ' if this will not fit on this page then move onto the next page
-                If dAvailable < dSectionHeight + dLineHeight Then
+                If dAvailable < dLineHeight Then
                     ' Need to set this to true cos the flag it re-incialised at start of this function
                     _bMoreToCome = True
                     Exit For
@@ -1102,7 +1102,7 @@ Public Class clsPrintManifest
                     clsTotalsData.dGrandTotalWeight += CDbl(gcmlFunction.GetValue(.Item("Weight").ToString, -1))
                     clsTotalsData.dGrandTotalCubic += CDbl(gcmlFunction.GetValue(.Item("Cubic").ToString, -1))
                     clsTotalsData.dGrandTotalItems += CDbl(gcmlFunction.GetValue(.Item("Items").ToString, -1))
-                    clsTotalsData.dGrandTotalConsignmentCost = gcmlFunction.GetValue(.Item("TotalAmount").ToString, -1)
+                    clsTotalsData.dGrandTotalConsignmentCost += gcmlFunction.GetValue(.Item("TotalAmount").ToString, -1)
 
                 End With
             Next
@@ -1209,11 +1209,11 @@ Public Class clsPrintManifest
             ' Estimated times are optional columns. When a column is missing, its token stays in
             ' the text.
             If _dtvView.Table.Columns.Contains("EstStartDateTime") Then
-                stbHeader.Replace("%EstStartDateTime%", HttpUtility.HtmlEncode(typConnection.mlpProcessor.FormatDate(CType(_dtvView(_iLineCounter)("EstStartDateTime"), Date), "DATE_andTime")))
+                stbHeader.Replace("%EstStartDateTime%", If(IsDBNull(_dtvView(_iLineCounter)("EstStartDateTime")), "", HttpUtility.HtmlEncode(typConnection.mlpProcessor.FormatDate(CType(_dtvView(_iLineCounter)("EstStartDateTime"), Date), "DATE_andTime"))))
             End If
 
             If _dtvView.Table.Columns.Contains("EstFinishDateTime") Then
-                stbHeader.Replace("%EstFinishDateTime%", HttpUtility.HtmlEncode(typConnection.mlpProcessor.FormatDate(CType(_dtvView(_iLineCounter)("EstFinishDateTime"), Date), "DATE_andTime")))
+                stbHeader.Replace("%EstFinishDateTime%", If(IsDBNull(_dtvView(_iLineCounter)("EstFinishDateTime")), "", HttpUtility.HtmlEncode(typConnection.mlpProcessor.FormatDate(CType(_dtvView(_iLineCounter)("EstFinishDateTime"), Date), "DATE_andTime"))))
             End If
 
             stbHeader.Replace("%SealNumber%", HttpUtility.HtmlEncode(_dtvView(_iLineCounter)("SealNumber").ToString))
@@ -1699,18 +1699,24 @@ DoneTimes:
             End If
 
             For _iLineCounter = _iLineCounter To _dtvView.Count - 1
-                If dLineHeight > dAvailable Then
-                    ' Need to set this to true cos the flag it re-incialised at start of this function
-                    _bMoreToCome = True
-                    Exit For
-                End If
-
                 ' Only the freight description wraps. The line takes the larger of the template
                 ' height and the wrapped height.
                 If dLine1Column3Width <> 0 Then
                     dLine1Column2Height = clsCommonFunctions.GetWrappedTextHeight(_dtvView(_iLineCounter)("FreightDesc").ToString, dLine1Column3Width, typConnection, cHeights, "Verdana", 9, Drawing.FontStyle.Regular)
 
                     dLineHeight = Math.Max(cHeights, dLine1Column2Height)
+                End If
+
+                ' The item line printed under a merged row must fit on the same page.
+                If _dtvView.Table.Columns.Contains("CNItemLineID") Then
+                    If _dtvView(_iLineCounter)("CNItemLineID") > 0 Then GetReportXML("ItemLine", dItemLineHeight, typConnection)
+                End If
+
+                ' The first row of a page is always printed, so paging always moves on.
+                If dLineHeight + dItemLineHeight > dAvailable AndAlso dSectionHeight > 0 Then
+                    ' Need to set this to true cos the flag it re-incialised at start of this function
+                    _bMoreToCome = True
+                    Exit For
                 End If
 
                 stbLines.Append(sLine)
@@ -2425,6 +2431,7 @@ DoneTimes:
                 sFilename = IO.Path.GetTempPath() & lrRow("Filename")
                 Dim urlGetFiles = String.Format("http://{0}:{1}/api/DocumentStorage/GetDocumentStorage", sysInfo.ServerIP, sysInfo.ServerPortNo)
                 Dim responseMessage As HttpResponseMessage = gcmlAPIHelper.GetDocumentStorage(urlGetFiles, lrRow.Item("DocStorageID"), "")
+                typFileContent = Nothing
                 If responseMessage.IsSuccessStatusCode Then
                     typFileContent = JsonConvert.DeserializeObject(Of cls_FileStructure)(responseMessage.Content.ReadAsStringAsync().Result)
                 End If
