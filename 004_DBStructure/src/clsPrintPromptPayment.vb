@@ -268,6 +268,7 @@ Public Class clsPrintPromptPayment
         Try
             Dim iHeaderHeight As Integer
             Dim iFooterHeight As Integer
+            Dim iPageFooterHeight As Integer
             Dim iLineHeight As Integer
             Dim sHeader As String = ""
 
@@ -339,9 +340,10 @@ Public Class clsPrintPromptPayment
                 End If
 
                 ' The footer depends on _bMoreToCome: a page with more to follow gets PageFooter,
-                ' and the final page gets the document footer. iFooterHeight is overwritten with
-                ' this footer's height, so the next page's space budget uses that height.
-                _stbCurrentPage.Append(GetFooter(iFooterHeight))
+                ' and the final page gets the document footer. iFooterHeight keeps the larger of
+                ' this footer's height and the reserve so far, so later pages leave room for either.
+                _stbCurrentPage.Append(GetFooter(iPageFooterHeight))
+                iFooterHeight = Math.Max(iFooterHeight, iPageFooterHeight)
             Loop
 
             'Add last page...
@@ -359,7 +361,7 @@ Public Class clsPrintPromptPayment
                 _sPages(lCount) = _stbCurrentPage.ToString
             Next
 
-            clsPrinting.GetPrintingImages(_stbCurrentPage.ToString, _hstImages, _typConnection)
+            clsPrinting.GetPrintingImages(String.Join("", _sPages), _hstImages, _typConnection)
 
             Dim prvPreview As New Print_Preview.PrintPreview(False)
 
@@ -802,7 +804,7 @@ Public Class clsPrintPromptPayment
                     stbLines.Append(sLineDetail)
                     clsCommonFunctions.SetXMLPosition(stbLines, "LineYPlus", iLineYPos, _typConnection)
 
-                    stbLines.Replace("%LineY1%", iLineDetailHeight)
+                    stbLines.Replace("%LineY1%", iLineYPos)
                     stbLines.Replace("%AdjCode%", HttpUtility.HtmlEncode(._AdjustmentTypeCode))
                     stbLines.Replace("%AdjDesc%", HttpUtility.HtmlEncode(._AdjustmentTypeDesc))
                     stbLines.Replace("%Amount%", HttpUtility.HtmlEncode(_typConnection.mlpProcessor.FormatNumber(.Amount, clsFormat.FormatNumericValue("PromptPayment_ADJ_AMT", _typConnection, "Currency"))))
@@ -886,7 +888,7 @@ Public Class clsPrintPromptPayment
                     stbLines.Append(sLineDetail)
                     clsCommonFunctions.SetXMLPosition(stbLines, "LineYPlus", iLineYPos, _typConnection)
 
-                    stbLines.Replace("%LineY1%", iLineDetailHeight)
+                    stbLines.Replace("%LineY1%", iLineYPos)
                     stbLines.Replace("%TaxCode%", HttpUtility.HtmlEncode(._TaxCode))
                     stbLines.Replace("%TaxDesc%", HttpUtility.HtmlEncode(._TaxDesc))
                     stbLines.Replace("%TaxRate%", HttpUtility.HtmlEncode(_typConnection.mlpProcessor.FormatNumber(.TaxRate, clsFormat.FormatNumericValue("PromptPayment_WT_PERC", _typConnection, "Currency"))))
