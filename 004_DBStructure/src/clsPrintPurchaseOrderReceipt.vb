@@ -277,12 +277,14 @@ Public Class clsPrintPurchaseOrderReceipt
                     iAvailable -= iLength
                     iSectionHeight += iLength
                     ' GetBatchLines overwrites iHeaderLength with the height it used. That height
-                    ' is added to the running Y and the totals, then cleared.
+                    ' is added to the running Y and the totals, then cleared and set back to the
+                    ' BatchLine height for the next line's check.
                     stbLines.Append(GetBatchLines(iTempY1, iHeaderLength, iAvailable, typConnection))
                     iTempY1 += iHeaderLength
                     iSectionHeight += iHeaderLength
                     iAvailable -= iHeaderLength
                     iHeaderLength = 0
+                    GetReportXML("BatchLine", typConnection, iHeaderLength)
 
                     If _bMoreToCome Then
                         _bLineContinued = True
@@ -398,6 +400,10 @@ Public Class clsPrintPurchaseOrderReceipt
                 iHeight += iNumberOfQuestions
                 iAvailable -= iNumberOfQuestions
                 iNumberOfQuestions = 0
+                If bContinued Then
+                    sTemplate = GetReportXML("BatchLine", typConnection, iLength)
+                    bContinued = False
+                End If
 
                 ' The question index is kept across a page break, so the remaining questions of
                 ' this batch print first on the next page.
@@ -418,12 +424,14 @@ Public Class clsPrintPurchaseOrderReceipt
     Private Function GetQAQuestions(iHeight As Integer, ByRef iSectionHeight As Integer, iAvailable As Integer, typConnection As IConnectionVars) As String
         Dim iLength As Integer
         Dim stbQuestion As New StringBuilder
+        Dim fntQuestion As Font = Nothing
+        Dim psPrintingSystem As DevExpress.XtraPrinting.PrintingSystem = Nothing
         Try
             Dim sQuestion As String = ""
-            Dim fntQuestion As New Font("Arial", 10, FontStyle.Regular)
+            fntQuestion = New Font("Arial", 10, FontStyle.Regular)
             Dim dblWidth As Double = 140
             Dim szfBox As New Drawing.SizeF
-            Dim psPrintingSystem As New DevExpress.XtraPrinting.PrintingSystem
+            psPrintingSystem = New DevExpress.XtraPrinting.PrintingSystem
             Dim brkGraph As DevExpress.XtraPrinting.BrickGraphics
             Dim sSnippet As String = ""
 
@@ -480,6 +488,7 @@ Public Class clsPrintPurchaseOrderReceipt
                     If iChars < sQuestion.Length AndAlso iAvailable - iLineCount < iLength Then
                         'Check we can fit the next line on the page
                         _bMoreToCome = True
+                        stbQuestion.Length -= sSnippet.Length
                         Exit For
                     End If
                 End While
@@ -504,6 +513,13 @@ Public Class clsPrintPurchaseOrderReceipt
             Return stbQuestion.ToString
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        Finally
+            If fntQuestion IsNot Nothing Then
+                fntQuestion.Dispose()
+            End If
+            If psPrintingSystem IsNot Nothing Then
+                psPrintingSystem.Dispose()
+            End If
         End Try
         Return stbQuestion.ToString
     End Function
