@@ -368,6 +368,7 @@ Public Class clsPrintRequest
                             If typPrinterPreference IsNot Nothing Then
                                 If Not String.IsNullOrEmpty(typPrinterPreference.PrinterName) Then
                                     sPrinterName = typPrinterPreference.PrinterName
+                                    pstPrinterSetting.PrinterName = sPrinterName
                                 End If
                             End If
                         End If
@@ -522,9 +523,11 @@ Public Class clsPrintRequest
 
             System.IO.File.Copy(sDocStorageFolder, sFilepath, True)
 
-            clsFilePrinting.PrintPDFFromServer(sFilepath, pstPrinterSetting, typConnection)
-
-            System.IO.File.Delete(sFilepath)
+            Try
+                clsFilePrinting.PrintPDFFromServer(sFilepath, pstPrinterSetting, typConnection)
+            Finally
+                System.IO.File.Delete(sFilepath)
+            End Try
 
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
