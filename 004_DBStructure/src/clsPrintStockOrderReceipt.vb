@@ -385,6 +385,7 @@ Public Class clsPrintStockOrderReceipt
 
                 iAvailable -= iBatchHeight
                 iBatchHeight = 0
+                GetReportXML("BatchLine", iBatchHeight)
                 ' GetBatchLines ran out of room part way through this line's batches. Exit For
                 ' skips Next, so _iLineCounter stays on this line and _iBatchLineCounter keeps its
                 ' place; the next page repeats the line with the continued text and prints the
