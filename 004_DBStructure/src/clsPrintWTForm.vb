@@ -122,6 +122,8 @@ Public Class clsPrintWTForm
             ' keys "DOCUMENT_HEADER_A", "LINE_DETAILS_A" and "DOCUMENT_FOOTER_A".
             If _typWTaxFormat.TextField1 <> "" Then
                 _sFormatSuffix = "_" & _typWTaxFormat.TextField1
+            Else
+                _sFormatSuffix = ""
             End If
 
             _typWTForm = typWTForm
@@ -214,7 +216,7 @@ Public Class clsPrintWTForm
 
                     ' Two copy names per page, so the page count is the ceiling of n/2. For
                     ' example, 5 names give Int(6 / 2) = 3 pages. The last page then has only
-                    ' %CopyType1% filled, and %CopyType2% is not replaced.
+                    ' %CopyType1% filled, and %CopyType2% is blanked.
                     For iIndex = 0 To CInt(Int((dstCopyNames.Tables(0).Rows.Count + 1) / 2)) - 1 Step 1
                         ReDim Preserve _sPages(iIndex)
                         sContent = New Text.StringBuilder(_stbCurrentPage.ToString)
@@ -223,6 +225,8 @@ Public Class clsPrintWTForm
                         If dstCopyNames.Tables(0).Rows.Count > iIndex * 2 + 1 Then
                             sContent.Replace(
                                 "%CopyType2%", dstCopyNames.Tables(0).Rows(iIndex * 2 + 1).Item("Description").ToString)
+                        Else
+                            sContent.Replace("%CopyType2%", "")
                         End If
                         _sPages(iIndex) = sContent.ToString
                     Next
@@ -557,12 +561,14 @@ Public Class clsPrintWTForm
             If Not IsNothing(hstLines) Then
                 'show values
                 For Each sLineIndex In hstLines.Keys
+                    typLine = CType(hstLines.Item(sLineIndex), cls_WTFormPrintLine)
+                    ' Stacked lines beyond the sixth are skipped; fixed-position lines still print.
+                    If iLineCount > 5 AndAlso (typLine.WTLineType.ID = 0 Or typLine.WTLineType.NumField1 = 15.0) Then Continue For
+
                     ' Each pass appends a fresh copy of the line template, then runs Replace over
                     ' the whole builder. This works only because earlier copies have every
                     ' placeholder already filled, so each branch below must replace all of them.
                     stbReturn.Append(sLineXML)
-
-                    typLine = CType(hstLines.Item(sLineIndex), cls_WTFormPrintLine)
 
                     With typLine
                         stbReturn.Replace("%DatePaid%", _typConnection.mlpProcessor.FormatDate(.DatePaid, "DATE_Short"))
@@ -579,9 +585,8 @@ Public Class clsPrintWTForm
                             iLineLength += iHeaderHeight
                             iLineCount += 1
 
-                            ' Exit For leaves the whole loop after the sixth stacked line, so any
-                            ' later keys, fixed-position ones included, are not printed.
-                            If iLineCount > 5 Then Exit For
+                            ' After the sixth stacked line, later stacked keys are skipped at the
+                            ' top of the loop, while fixed-position ones are still printed.
                         Else
                             stbReturn.Replace("%TaxDesc%", HttpUtility.HtmlEncode(""))
                             ' Fixed lines sit at their own type's position, so two types with
