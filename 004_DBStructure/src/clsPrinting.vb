@@ -233,6 +233,7 @@ Public Class clsPrinting
                     hstImages.Item(sKey) = GetImage(sKey, typConnection)
                 End If
             Next
+            bReturn = True
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex)
         End Try
@@ -346,6 +347,7 @@ Public Class clsPrinting
             sPrintedOn = typConnection.mlpProcessor.FormatDate(Now, "DATE_AndTime")
             sReportXML = Replace(sReportXML, "%UserName%", typConnection.chlHandler.UserName, , , CompareMethod.Text)
             sReportXML = Replace(sReportXML, "%PrintedOn%", sPrintedOn, , , CompareMethod.Text)
+            Dim bSuppressErrors As Boolean = PrintPreview.SuppressErrors
             If (typConnection.chlHandler.SuppressMessages) Then PrintPreview.SuppressErrors = True
             Dim streamPDF As New IO.MemoryStream
             _prnPreview.PrintTo(EnumExportType.PDF, _
@@ -354,6 +356,7 @@ Public Class clsPrinting
                                 hstImages, _
                                 "", _
                                 streamPDF, Nothing)
+            PrintPreview.SuppressErrors = bSuppressErrors
             If Not PrintPreview.ErrorException Is Nothing Then
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, PrintPreview.ErrorException)
                 PrintPreview.ErrorException = Nothing
@@ -383,11 +386,13 @@ Public Class clsPrinting
             sPrintedOn = typConnection.mlpProcessor.FormatDate(Now, "DATE_AndTime")
             sReportXML = Replace(sReportXML, "%UserName%", typConnection.chlHandler.UserName, , , CompareMethod.Text)
             sReportXML = Replace(sReportXML, "%PrintedOn%", sPrintedOn, , , CompareMethod.Text)
+            Dim bSuppressErrors As Boolean = PrintPreview.SuppressErrors
             If (typConnection.chlHandler.SuppressMessages) Then PrintPreview.SuppressErrors = True
             _prnPreview.PrintToPDF(sReportXML, _
                                    dtsReport, Nothing, _
                                    hstImages, _
                                    sFilePathAndName)
+            PrintPreview.SuppressErrors = bSuppressErrors
             If Not PrintPreview.ErrorException Is Nothing Then
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, PrintPreview.ErrorException)
                 PrintPreview.ErrorException = Nothing
