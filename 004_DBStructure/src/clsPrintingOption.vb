@@ -574,6 +574,7 @@ Public Class clsPrintingOption
                         ' %GLPeriod% takes the period's GLPeriod value, not either of its names.
                         .Filename = Replace(.Filename, "%GLPeriod%", typGLPeriod.GLPeriod, , , vbTextCompare)
                         .Filename = ReplaceInternalVariable(.Filename, "%StatementMonth%", typGLPeriod.PeriodName, typConnection)
+                        .Filename = clsCommonFunctions.GetValidFilename(.Filename, typConnection)
                         .FilePath = typTemplate.ExportFileInfo.Path
                         .ShowSaveAsDialogBeforeExport = True
                     End With
@@ -851,9 +852,8 @@ Public Class clsPrintingOption
             Dim typTemplate As cls_EmailDocumentTemplate
             Dim typEmail As New cls_Email
             Dim strOrderNo As String = ""
-            ' strOrderNo is filled only when the order is loaded here. With a passed-in
-            ' typSalesOrder it stays "", and <<DOCUMENTNO>> is removed from both the subject and
-            ' the filename.
+            ' strOrderNo is filled after the load step, so a passed-in typSalesOrder also fills
+            ' <<DOCUMENTNO>> in both the subject and the filename.
             If typSalesOrder Is Nothing Then
                 If bIsQuote Then
                     typSalesOrder = clsSalesOrder_Quote.GetSalesOrder(lSalesOrderID, typConnection, True)
@@ -865,6 +865,7 @@ Public Class clsPrintingOption
                     strOrderNo = typSalesOrder.OrderNo & "-" & typSalesOrder.BackOrderNo
                 End If
             End If
+            If bIsQuote Then strOrderNo = typSalesOrder.OrderNo Else strOrderNo = typSalesOrder.OrderNo & "-" & typSalesOrder.BackOrderNo
 
             typTemplate = New cls_EmailDocumentTemplate
             ' The template type depends on bIsQuote, while the same lSalesOrderID is passed in
