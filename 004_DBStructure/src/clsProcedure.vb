@@ -1207,7 +1207,7 @@ Public Class clsProcedure
                     Case eSearchField.Description
                         ' A description search adds a condition that matches no procedure, so
                         ' it always returns False.
-                        strSQL &= " [ID] = 0 " 'Single searching not used, only links to documents
+                        strSQL &= " [VALLATRO_Procedure].[ID] = 0 " 'Single searching not used, only links to documents
                 End Select
 
                 If Val(sSearch1) > 0 Then
@@ -1286,9 +1286,10 @@ Public Class clsProcedure
             'the default wastage amount is populated
 
             Dim drwFinProd As DataRow = Nothing
-            ' Table.Rows walks every row of the underlying table and ignores the view's
-            ' RowFilter and Sort.
-            For Each drwFinProd In typFinProducts.Table.Rows
+            ' The view itself is walked, so its RowFilter and Sort apply and deleted rows
+            ' are skipped.
+            For Each drvFinProd As DataRowView In typFinProducts
+                drwFinProd = drvFinProd.Row
 
                 InsertWastageRowIntoDataView(hstIncomingFormulaLines, _
                                                 drwFinProd.Item("ProductID"), _
