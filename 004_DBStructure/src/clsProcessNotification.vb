@@ -65,9 +65,8 @@ NoRecords:
                         typResult.NotificationsSkipped += typResultRow.NotificationsSkipped
                     End If
 
-                    ' Per-row codes are added together, so with several rows the total need not
-                    ' equal any single result code.
-                    typResult.Result += typResultRow.Result
+                    ' The overall code keeps the most severe per-row result code.
+                    typResult.Result = Math.Max(typResult.Result, typResultRow.Result)
                     typResult.Exceptions += typResultRow.Exceptions
                     If Not typResultRow.Errors Is Nothing AndAlso typResultRow.Errors.Count > 0 Then
                         If typResult.Errors Is Nothing Then typResult.Errors = New List(Of String)
@@ -293,8 +292,8 @@ NoRecords:
                                 If dv.Table.Columns.Contains("FileName") AndAlso dv.Count > 0 Then
                                     Dim strFilename As String = ""
                                     If lstEventFieldSetups.Where(Function(typField) typField._FieldName = "PODImageFileName").Count > 0 Then strFilename = System.IO.Path.GetFileName(dv(0).Item("PODImageFileName").ToString)
-                                    If lstEventFieldSetups.Where(Function(typField) typField._FieldName = "PODReport").Count > 0 Then strFilename = String.Format("POD_{0}_{1}.pdf", dv(0).Item("Consignment_Number").ToString, Now.ToString("yyyyddmmhhss"))
-                                    If lstEventFieldSetups.Where(Function(typField) typField._FieldName = "POPReport").Count > 0 Then strFilename = String.Format("POP_{0}_{1}.pdf", dv(0).Item("Consigment_Number").ToString, Now.ToString("yyyyddmmhhss"))
+                                    If lstEventFieldSetups.Where(Function(typField) typField._FieldName = "PODReport").Count > 0 Then strFilename = String.Format("POD_{0}_{1}.pdf", dv(0).Item("Consignment_Number").ToString, Now.ToString("yyyyMMddHHmmss"))
+                                    If lstEventFieldSetups.Where(Function(typField) typField._FieldName = "POPReport").Count > 0 Then strFilename = String.Format("POP_{0}_{1}.pdf", dv(0).Item("Consignment_Number").ToString, Now.ToString("yyyyMMddHHmmss"))
                                     If strFilename <> "" Then
                                         ' The extension added is the enum member name of the
                                         ' configured image format. It is appended even after a
