@@ -96,7 +96,7 @@ Public Class clsProdKitProd
                 GetSQL_Insert_ProdKitProd = GetSQL_Insert_ProdKitProd & " ( "
                 GetSQL_Insert_ProdKitProd = GetSQL_Insert_ProdKitProd & "  " & CStr(.ProductID)
                 GetSQL_Insert_ProdKitProd = GetSQL_Insert_ProdKitProd & ", " & CStr(.KitProductID)
-                GetSQL_Insert_ProdKitProd = GetSQL_Insert_ProdKitProd & ", " & CStr(.KitQuantity)
+                GetSQL_Insert_ProdKitProd = GetSQL_Insert_ProdKitProd & ", " & .KitQuantity.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 ' Sequence is a string, so it goes through Str2SQL. The other values are appended
                 ' as plain CStr text.
                 GetSQL_Insert_ProdKitProd = GetSQL_Insert_ProdKitProd & ", " & typConnection.dbcConnector.Str2SQL(.Sequence)
@@ -125,7 +125,7 @@ Public Class clsProdKitProd
                 GetSQL_Update_ProdKitProd = GetSQL_Update_ProdKitProd & " SET "
                 GetSQL_Update_ProdKitProd = GetSQL_Update_ProdKitProd & "  [ProductID] = " & CStr(.ProductID)
                 GetSQL_Update_ProdKitProd = GetSQL_Update_ProdKitProd & ", [KitProductID] = " & CStr(.KitProductID)
-                GetSQL_Update_ProdKitProd = GetSQL_Update_ProdKitProd & ", [KitQuantity] = " & CStr(.KitQuantity)
+                GetSQL_Update_ProdKitProd = GetSQL_Update_ProdKitProd & ", [KitQuantity] = " & .KitQuantity.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 GetSQL_Update_ProdKitProd = GetSQL_Update_ProdKitProd & ", [Sequence] = " & typConnection.dbcConnector.Str2SQL(.Sequence)
                 GetSQL_Update_ProdKitProd = GetSQL_Update_ProdKitProd & ", [KitProductGroupID] = " & CStr(.KitProductGroupID)
                 GetSQL_Update_ProdKitProd = GetSQL_Update_ProdKitProd & ", [ShowOnReceipt] = " & CStr(.ShowOnReceipt)
@@ -245,7 +245,7 @@ Public Class clsProdKitProd
 
         Try
             Dim l_strSQL As String = ""
-            l_strSQL = " SELECT SUM( KitQuantity * " & CStr(decQtyToMake) & ")"
+            l_strSQL = " SELECT SUM( KitQuantity * " & decQtyToMake.ToString(System.Globalization.CultureInfo.InvariantCulture) & ")"
             l_strSQL &= " FROM [ProdKitProd]  "
             l_strSQL &= " WHERE ProductID = " & CStr(lProductID)
 
@@ -283,11 +283,12 @@ Public Class clsProdKitProd
             With InitialiseDataset.Tables(0).Columns
                 .Add(New DataColumn("ID", GetType(Long)))
                 .Add(New DataColumn("ProductID", GetType(Long)))
-                .Add(New DataColumn("KitProdID", GetType(Long)))
+                .Add(New DataColumn("KitProductID", GetType(Long)))
                 .Add(New DataColumn("KitProdCode", GetType(String)))
                 .Add(New DataColumn("KitProdDesc", GetType(String)))
                 .Add(New DataColumn("KitQuantity", GetType(Decimal)))
                 .Add(New DataColumn("KitProductGroupID", GetType(Long)))
+                .Add(New DataColumn("KitProductGroup", GetType(String)))
                 .Add(New DataColumn("Sequence", GetType(String)))
                 .Add(New DataColumn("ShowOnReceipt", GetType(Boolean)))
                 .Add(New DataColumn("ExcludeFromSalesStats", GetType(Boolean)))
@@ -356,14 +357,15 @@ Public Class clsProdKitProd
                 For lIndex As Integer = 0 To dtsDataset.Tables(0).Rows.Count - 1
                     ' Rows with a KitProductID of 0 are not mapped.
                     If Val(dtsDataset.Tables(0).Rows(lIndex)("KitProductID")) <> 0 Then
-                        ReDim Preserve arrProdKitProd(lIndex)
-                        ' The array index follows the row index in the dataset.
-                        arrProdKitProd(lIndex) = Populate_ProdKitProd(CLng(lIndex), dtsDataset, typConnection)
+                        Dim lSlot As Integer = arrProdKitProd.Length
+                        ReDim Preserve arrProdKitProd(lSlot)
+                        ' Each mapped row takes the next free slot in the array.
+                        arrProdKitProd(lSlot) = Populate_ProdKitProd(CLng(lIndex), dtsDataset, typConnection)
 
                         ' A positive lProductID replaces the ProductID read from each row. A value
                         ' of 0 or less keeps the row's own value.
                         If lProductID > 0 Then
-                            arrProdKitProd(lIndex).ProductID = lProductID
+                            arrProdKitProd(lSlot).ProductID = lProductID
                         End If
                     End If
                 Next

@@ -362,6 +362,26 @@ Public Class ManufacturingTests
     End Sub
 
     <Fact>
+    Public Sub KitComponent_SavedAndUpdated_UnderACommaDecimalCulture_KeepsItsFractionalQuantity()
+        Dim culSaved As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            With gtypConnection.dbcConnector
+                ' The product style screen's kit part: 2.5 of the component, later changed to 0.75.
+                Dim typPart As New cls_ProdKitProd With {.ProductID = 3, .KitProductID = 4, .KitQuantity = 2.5, .Sequence = "1"}
+                Assert.True(.ExecSQL(DBStructure.clsProdKitProd.GetSQL_Insert_ProdKitProd(typPart, gtypConnection)), "" & .GetErrorException?.Message)
+                typPart.ID = .Identity
+                Assert.Equal(2.5, CDbl(Scalar("SELECT [KitQuantity] FROM [ProdKitProd]")))
+                typPart.KitQuantity = 0.75
+                Assert.True(.ExecSQL(DBStructure.clsProdKitProd.GetSQL_Update_ProdKitProd(typPart, gtypConnection)), "" & .GetErrorException?.Message)
+                Assert.Equal(0.75, CDbl(Scalar("SELECT [KitQuantity] FROM [ProdKitProd]")))
+            End With
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culSaved
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub JobOperation_SavedAndUpdated_UnderACommaDecimalCulture_KeepsItsFractionalHours()
         Dim objOperations As New DBStructure.clsMFGJobOperation(gtypConnection)
         Dim culSaved As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
