@@ -301,6 +301,7 @@ Public Class clsProdWHBatchBinReceipt
                     End If
                 End If
             End If
+            typBinReceipt = New LANTAVIA.Entities.cls_WMS_ProdWHBatchBinReceipt
             typBinReceipt.ProdWHBatchBinID = typProdWHBatchBin.ID
             typBinReceipt.SOHQty = dSurplus
 
@@ -499,9 +500,9 @@ Public Class clsProdWHBatchBinReceipt
                         typTemp.ReferenceDetailLineID = dr.Item("ReferenceDetailLineID")
                         typTemp.ProdWHBatchBinID = typProdWHBatchBin.ID
 
-                        ' A failed save returns 0, not -1, so the caller goes on to its fallback
-                        ' searches even if some original receipts were already written.
-                        If Not SaveProdWHBatchBinReceipt(typTemp, typTransaction, typConnection) Then Return 0
+                        ' A failed save returns -1, so the caller stops rather than going on to
+                        ' its fallback searches after some original receipts were already written.
+                        If Not SaveProdWHBatchBinReceipt(typTemp, typTransaction, typConnection) Then Return -1
                     Next
             End Select
 
@@ -534,6 +535,7 @@ Public Class clsProdWHBatchBinReceipt
                 Case StockTransType.Sale_Despatch 'There can only be one receipt link per despatch detail because of the ReferenceDetailLineID
                     'Look for the BinReceipt to which the despatched stock is linked
                     sConditionStr = "WHERE ProdWHBatchBinID = " & typProdWHBatchBin.ID & " AND ReferenceID = " & typTransaction.ReferenceID
+                    sConditionStr += " AND ReferenceDetailLineID = " & typTransaction.ReferenceDetailLineID
                     sConditionStr += " AND ReferenceTypeID = " & clsParamVar.GetID(typConnection, "STOCK_TRANSACTION_TYPE", typTransaction.TransactionType, LANTAVIA.Enums.ReturnTypes.NumField1, False)
 
                     sSQLString = GetSQL_WMS_ProdWHBatchBinReceipt(typConnection, sConditionStr)
