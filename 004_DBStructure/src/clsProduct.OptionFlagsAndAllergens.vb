@@ -131,6 +131,7 @@ End Class
                Dim sSQL As String = "DELETE FROM ProductAllergen WHERE ProductID = " & typProduct.ID
                bReturn = typConnection.dbcConnector.ExecTransaction(sSQL)
                If Not bReturn Then
+                   If Not bWithinTxn Then typConnection.dbcConnector.RollbackTransaction()
                    Return False
                End If
 
@@ -141,6 +142,7 @@ End Class
                    sSQL = GetSQL_Insert_ProductAllergen(typProductAllergen, typConnection)
                    bReturn = typConnection.dbcConnector.ExecSQL(sSQL)
                    If Not bReturn Then
+                       If Not bWithinTxn Then typConnection.dbcConnector.RollbackTransaction()
                        Return False
                    End If
                Next
@@ -154,9 +156,10 @@ End Class
                        typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                    End If
                End If
-               Return True
+               Return bReturn
 
            Catch ex As Exception
+               If Not bWithinTxn Then typConnection.dbcConnector.RollbackTransaction()
                typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
                Return False
            End Try
