@@ -35,6 +35,7 @@ Public Class clsProductDescription
                 Case TrueFalseErrorType.ucError
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name,
                         typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                    Return Nothing
                 Case TrueFalseErrorType.ucFalse
                     With dtsProductDescription.Tables(0).Rows(0)
                         GetProductDescription.ID = CLng(.Item("ID"))
