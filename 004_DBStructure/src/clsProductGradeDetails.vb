@@ -32,7 +32,7 @@ Public Class clsProductGradeDetails
             sSQL &= " SELECT "
             sSQL &= "  [Param].[ID] "
             sSQL &= ", ISNULL(Param_ML.Code, Param.Code) AS Code "
-            sSQL &= ", ISNULL(Param_ML.Code, Param.Description) AS Description "
+            sSQL &= ", ISNULL(Param_ML.Description, Param.Description) AS Description "
             sSQL &= ", Param.NumField1 AS PrincipalID"
             sSQL &= ", Param.Active "
             sSQL &= " FROM [Param] "
