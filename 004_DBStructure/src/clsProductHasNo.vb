@@ -52,7 +52,10 @@ Public Class clsProductHasNo
 			' as well. An empty HasNoList therefore leaves the product with no links.
 			Dim sSQL As String = "DELETE FROM ProductHasNo WHERE ProductID = " & typProduct.ID
 			bTxnSuccessful = typConnection.dbcConnector.ExecTransaction(sSQL)
-			If Not bTxnSuccessful Then Return False
+			If Not bTxnSuccessful Then
+				If Not bWithinTxn Then typConnection.dbcConnector.RollbackTransaction()
+				Return False
+			End If
 
 			For Each typProductHasNo As LANTAVIA.Entities.cls_ProductHasNo In typProduct.HasNoList
 				' Each entry is tied to this product before its insert, overwriting any ProductID
@@ -60,7 +63,10 @@ Public Class clsProductHasNo
 				typProductHasNo.ProductID = typProduct.ID
 				sSQL = GetSQL_Insert_ProductHasNo(typProductHasNo, typConnection)
 				bTxnSuccessful = typConnection.dbcConnector.ExecSQL(sSQL)
-                If Not bTxnSuccessful Then Return False
+                If Not bTxnSuccessful Then
+                    If Not bWithinTxn Then typConnection.dbcConnector.RollbackTransaction()
+                    Return False
+                End If
 			Next
 
 			' Only allow txn to be committed if it is running this function.
@@ -78,9 +84,10 @@ Public Class clsProductHasNo
 				End If
 			End If
 
-			Return True
+			Return bTxnSuccessful
 
 		Catch Ex As Exception
+			If Not bWithinTxn Then typConnection.dbcConnector.RollbackTransaction()
 			typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, Ex, MsgBoxStyle.Critical)
 			Return False
 		End Try
