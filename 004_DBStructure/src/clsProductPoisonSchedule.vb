@@ -54,7 +54,10 @@ Public Class clsProductPoisonSchedule
             ' schedules.
             Dim sSQL As String = "DELETE FROM ProductPoisonSchedule WHERE ProductID = " & typProduct.ID
             bTxnSuccessful = typConnection.dbcConnector.ExecTransaction(sSQL)
-            If Not bTxnSuccessful Then Return False
+            If Not bTxnSuccessful Then
+                If Not bWithinTxn Then typConnection.dbcConnector.RollbackTransaction()
+                Return False
+            End If
 
             For Each typProductPoisonSchedule As LANTAVIA.Entities.cls_ProductPoisonSchedule In typProduct.PoisonSchedules
                 ' Every entry is tied to this product before its insert, whatever ProductID it
@@ -62,7 +65,10 @@ Public Class clsProductPoisonSchedule
                 typProductPoisonSchedule.ProductID = typProduct.ID
                 sSQL = GetSQL_Insert_ProductPoisonSchedule(typProductPoisonSchedule, typConnection)
                 bTxnSuccessful = typConnection.dbcConnector.ExecSQL(sSQL)
-                If Not bTxnSuccessful Then Return False
+                If Not bTxnSuccessful Then
+                    If Not bWithinTxn Then typConnection.dbcConnector.RollbackTransaction()
+                    Return False
+                End If
             Next
 
             ' Only allow txn to be committed if it is running this function.
@@ -80,9 +86,10 @@ Public Class clsProductPoisonSchedule
                 End If
             End If
 
-            Return True
+            Return bTxnSuccessful
 
         Catch Ex As Exception
+            If Not bWithinTxn Then typConnection.dbcConnector.RollbackTransaction()
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, Ex, MsgBoxStyle.Critical)
             Return False
         End Try
