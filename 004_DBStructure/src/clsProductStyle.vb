@@ -61,6 +61,7 @@ Public Class clsProductStyle
             strSQL = GetSQL_Update_ProductStyle(typStyle, typConnection)
             bReturnValue = typConnection.dbcConnector.ExecTransaction(strSQL)
             For Each typLine As cls_ProductStyleLine In typProduct.ProductStyleLines
+                If Not bReturnValue Then Exit For
                 Dim typProd As cls_Product
                 ' ProductID 0 marks a line that has no variant product yet. It is inserted,
                 ' and its new ID is stored on the line so the next save updates it instead of
@@ -136,7 +137,7 @@ Public Class clsProductStyle
             strSQL &= " FROM Param WHERE Param = " & typConnection.dbcConnector.Str2SQL("PRODUCT_STYLE_FORMAT")
             strSQL &= " AND Code = " & typConnection.dbcConnector.Str2SQL("DESCRIPTION_FORMAT")
             strSQL &= " AND Description <> " & typConnection.dbcConnector.Str2SQL(typProduct._ProductStyleDescriptionFormat)
-            bReturnValue = typConnection.dbcConnector.ExecTransaction(strSQL)
+            If bReturnValue Then bReturnValue = typConnection.dbcConnector.ExecTransaction(strSQL)
             ' Commit or rollback only happens when this method opened the transaction. On
             ' failure the connector's error is reported.
             If Not bWithinTxn Then
@@ -195,7 +196,7 @@ Public Class clsProductStyle
                     End If
                 Next
                 ' All kit statements are sent together as one batch.
-                typConnection.dbcConnector.ExecTransaction(strSQL)
+                If strSQL <> "" AndAlso Not typConnection.dbcConnector.ExecTransaction(strSQL) Then Return False
             End If
             Return True
         Catch excError As Exception
@@ -286,6 +287,7 @@ Public Class clsProductStyle
                 If bAutoGenerateStyleCode Then typProductStyle.Code = GetProductStyle(typProductStyle.ID, typConnection).Code
             End If
             For Each typLine As cls_ProductStyleLine In typStyleProduct.ProductStyleLines
+                If Not bReturnValue Then Exit For
                 Dim typProd As cls_Product = GetProductFromStyle(typStyleProduct, typProductStyle, typLine, typConnection)
                 bReturnValue = clsProduct.InsertProduct(typProd, typConnection, True, Nothing, False, False)
                 If Not bReturnValue Then Exit For
