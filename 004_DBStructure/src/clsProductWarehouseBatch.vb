@@ -70,9 +70,12 @@ Public Class clsProductWarehouseBatch
             sCriteria = " WHERE ProductID = " & lProductID
             sCriteria &= " AND Serial_Batch = " & typConnection.dbcConnector.Str2SQL(sSerial_Batch)
             sCriteria &= " AND Active = 1 and SOHQty > 0"
-            ' GetWMS_ProdWHBatch returns an empty record with ID 0 when nothing matches, and that
-            ' is how "not found" is detected here.
-            If clsProductWarehouseBatch.GetWMS_ProdWHBatch(sCriteria, typConnection).ID = 0 Then
+            ' The dataset state tells "not found" apart from a failed query, which returns False.
+            Dim eTFError As TrueFalseErrorType = typConnection.dbcConnector.DatasetIsEmpty(typConnection.dbcConnector.GetDataSet(GetSQL_WMS_ProdWHBatch(typConnection, sCriteria)))
+            If eTFError = TrueFalseErrorType.Unknown Then
+                typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                Return False
+            ElseIf eTFError = TrueFalseErrorType.True Then
                 Return True
             ElseIf lReferenceID = 0 Then
                 Return False
@@ -88,7 +91,9 @@ Public Class clsProductWarehouseBatch
                     sCriteria &= " AND (Reference <> " & lReferenceID
                     sCriteria &= ")"
                 End If
-                If clsStockTransaction.GetWMS_StockTransaction(sCriteria, typConnection).ID = 0 Then
+                eTFError = typConnection.dbcConnector.DatasetIsEmpty(typConnection.dbcConnector.GetDataSet(clsStockTransaction.GetSQL_WMS_StockTransaction(typConnection, sCriteria)))
+                If eTFError = TrueFalseErrorType.Unknown Then typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                If eTFError = TrueFalseErrorType.True Then
                     Return True
                 End If
             End If
