@@ -345,6 +345,8 @@ Public Class clsProductWebsite
          typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical Or MsgBoxStyle.OkOnly)
       End Try
 
+      Return New cls_ProductWebsite
+
    End Function 'GetProductWebsite
 
    ''' <summary>
