@@ -993,10 +993,10 @@ Public Class clsProductionPrint
 
                     Dim overhead As Decimal
                     ' The overhead parameter is looked up by the GL period that contains the
-                    ' reporting date. When no period contains it, FirstOrDefault gives 0. Val
-                    ' returns 0 for text that does not start with a number, which gives zero
+                    ' reporting date. When no period contains it, FirstOrDefault gives 0. GetValue
+                    ' returns 0 for text that is no number, which gives zero
                     ' overhead.
-                    Dim monthlyOverhead As Decimal = Val(clsParamVar.GetValue(typConnection, "OVERHEAD_BY_PERIOD", ReturnTypes.ID, periodID, ReturnTypes.NumField1, _iLineCounter = 0, False).ToString)
+                    Dim monthlyOverhead As Decimal = gcmlFunction.GetValue(clsParamVar.GetValue(typConnection, "OVERHEAD_BY_PERIOD", ReturnTypes.ID, periodID, ReturnTypes.NumField1, _iLineCounter = 0, False).ToString, -1)
 
                     'Found the monthly overhead - now need actual working days
                     If allDaysWithLabour.Count > 0 Then
@@ -1016,7 +1016,7 @@ Public Class clsProductionPrint
 
                     ' Profit is contribution less this shift's overhead share, so rows in the same
                     ' day carry different overheads according to their shift percentages.
-                    profit = CDec(Val(item("TotalContribution").ToString) - overhead)
+                    profit = CDec(gcmlFunction.GetValue(item("TotalContribution").ToString, 2) - overhead)
                     stbReport.Replace("%Overhead%", HttpUtility.HtmlEncode( _
                                         typConnection.mlpProcessor.FormatNumber(overhead, "SignedCurrency")))
                     stbReport.Replace("%Profit%", HttpUtility.HtmlEncode( _
@@ -1449,13 +1449,6 @@ Public Class clsProductionPrint
 
             For _iLineCounter = _iLineCounter To _dtvView.Count - 1
 
-                ' Check if there is room to print
-                If dAvailable < dLineHeight Then
-                    'no more room. Set trigger to go to end of page processing
-                    _bMoreToCome = True
-                    Exit For
-                End If
-
                 ' Work out the height of the wrapped fields
                 If dQtyWrapWidth <> 0 Then
                     dQtyWrappedTextHeight = clsCommonFunctions.GetWrappedTextHeight(_dtvView.Item(_iLineCounter).Item("ProductCode").ToString,
@@ -1473,9 +1466,16 @@ Public Class clsProductionPrint
 
                 ' A row is as tall as its tallest wrapped field, and never shorter than the
                 ' format's line height. For example, a base of 5 with code text needing 8 and
-                ' description text needing 4 gives 8. The room check for the next row uses this
+                ' description text needing 4 gives 8. The room check below uses this
                 ' height.
                 dLineHeight = Math.Max(dLineY, Math.Max(dQtyWrappedTextHeight, dDescWrappedTextHeight))
+
+                ' Check if there is room to print
+                If dAvailable < dLineHeight Then
+                    'no more room. Set trigger to go to end of page processing
+                    _bMoreToCome = True
+                    Exit For
+                End If
 
                 ' Add the line
                 stbReport.Append(sLine)
