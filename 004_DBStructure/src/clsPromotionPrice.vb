@@ -392,6 +392,7 @@ Public Class clsPromotionPrice : Implements AdvancedTextBox.iGetDetails
             ' customer or a delivery run adds the exclusion joins.
             If lCustomerGroupID = 0 Then lCustomerGroupID = -1  'Indicates Customer Group 0 has no exclusions
             If lDeliveryRunID = 0 Then lDeliveryRunID = -1  'Indicates Delivery Run 0 has no exclusions (it is not possible)
+            If lCustomerID = 0 Then lCustomerID = -1  'Indicates Customer 0 has no exclusions
 
             GetSQL_PromotionPrice = " SELECT * FROM ("
             GetSQL_PromotionPrice = GetSQL_PromotionPrice & " SELECT "
