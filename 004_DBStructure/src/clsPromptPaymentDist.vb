@@ -222,17 +222,15 @@ Public Class clsPromptPaymentDist
             ' deleted first, then each line in DistLines is inserted again. An empty DistLines
             ' leaves the payment with no lines.
             sSQL = clsPromptPaymentDist.GetSQL_Delete_FMS_PromptPaymentDist(typPromptPayment.ID, typConnection)
-            If Not typConnection.dbcConnector.ExecTransaction(sSQL) Then Return False
             For iLoop As Integer = 0 To typPromptPayment.DistLines.Length - 1
                 ' The insert takes PromptPaymentID from the line itself, so the parent ID is
                 ' stamped onto each line object in place before its SQL is built.
                 typPromptPayment.DistLines(iLoop).PromptPaymentID = typPromptPayment.ID
-                sSQL = GetSQL_Insert_FMS_PromptPaymentDist(typPromptPayment.DistLines(iLoop), typConnection)
-                ' The loop stops at the first failed statement and returns False. The delete
-                ' and any inserts already run by earlier calls are not undone here.
-                If Not typConnection.dbcConnector.ExecTransaction(sSQL) Then Return False
+                sSQL &= GetSQL_Insert_FMS_PromptPaymentDist(typPromptPayment.DistLines(iLoop), typConnection)
+                ' The delete and all inserts are sent as one batch through a single
+                ' ExecTransaction call, so a failed statement fails the whole save.
             Next
-            Return True
+            Return typConnection.dbcConnector.ExecTransaction(sSQL)
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod().Name, ex, vbCritical)
         End Try
