@@ -131,6 +131,7 @@ Public Class clsPromptPaymentLine
 			sSQL = sSQL & ", [InvoiceDate] "
 			sSQL = sSQL & ", [BASCategoryID] "
 			sSQL = sSQL & ", [GSTAmount]"
+			sSQL = sSQL & ", [CategoryID] "
 
 			sSQL = sSQL & " ) "
 
@@ -145,6 +146,7 @@ Public Class clsPromptPaymentLine
 			sSQL = sSQL & ", [InvoiceDate] "
 			sSQL = sSQL & ", [BASCategoryID] "
 			sSQL = sSQL & ", [GSTAmount] * - 1 "
+			sSQL = sSQL & ", [CategoryID] "
 
 			sSQL = sSQL & " FROM [FMS_PromptPaymentLine] WHERE PromptPaymentID = " & lOrigPromptPaymentID
 
