@@ -252,6 +252,7 @@ Partial Public Class clsPurchaseOrder
         Catch ex As Exception
 
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            bSuccess = False
 
         End Try
 
