@@ -72,7 +72,7 @@ Public Class clsPurchaseOrderAnswer
                 sSQL &= "  " & .PurchaseOrderID
                 sSQL &= ", " & .PurchaseOrderBatchDetailID
                 sSQL &= ", " & .QuestionID
-                sSQL &= ", " & .NumericAnswer
+                sSQL &= ", " & .NumericAnswer.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL &= ", " & typConnection.dbcConnector.Str2SQL(.TextAnswer)
                 sSQL &= " ) "
 
@@ -106,7 +106,7 @@ Public Class clsPurchaseOrderAnswer
                 sSQL &= "  [PurchaseOrderID] = " & .PurchaseOrderID
                 sSQL &= ", [PurchaseOrderBatchDetailID] = " & .PurchaseOrderBatchDetailID
                 sSQL &= ", [QuestionID] = " & .QuestionID
-                sSQL &= ", [NumericAnswer] = " & .NumericAnswer
+                sSQL &= ", [NumericAnswer] = " & .NumericAnswer.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL &= ", [TextAnswer] = " & typConnection.dbcConnector.Str2SQL(.TextAnswer)
                 ' Every column is rewritten, so all fields of the object must hold current
                 ' values, not just the changed ones.

@@ -323,6 +323,26 @@ Public Class StandInFormsTests
     End Sub
 
     <Fact>
+    Public Sub PurchaseOrder_IsSavedWithItsFractionalAnswer_UnderACommaDecimalCulture()
+        ' An order with a line and its batch line, whose question was answered 2.5, loaded with its answers.
+        Dim htValues As New Hashtable From {{"@OrderID", Insert("INSERT INTO [PurchaseOrder] ([OrderNo]) VALUES ('P8001')")}}
+        htValues("@LineID") = Insert("INSERT INTO [PurchaseOrderLine] ([PurchaseOrderID], [QtyOrdered]) VALUES (@OrderID, 4)", htValues)
+        htValues("@BatchID") = Insert("INSERT INTO [PurchaseOrderBatchDetail] ([PurchaseOrderID], [PurchaseOrderLineID], [QtyOrdered]) VALUES (@OrderID, @LineID, 4)", htValues)
+        Insert("INSERT INTO [PurchaseOrderAnswer] ([PurchaseOrderID], [PurchaseOrderBatchDetailID], [QuestionID], [NumericAnswer], [TextAnswer]) VALUES (@OrderID, @BatchID, 1, 2.5, '')", htValues)
+        Dim typOrder As cls_PurchaseOrder = DBStructure.clsPurchaseOrder.GetPurchaseOrderDetails(CLng(htValues("@OrderID")), gtypConnection, True)
+
+        ' Saved again where the decimal separator is a comma: the answer stays one value, 2.5.
+        Dim culSaved As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.True(DBStructure.clsPurchaseOrder.UpdatePurchaseOrder(typOrder, False, gtypConnection), gchlHandler.GetMessageHistory())
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culSaved
+        End Try
+        Assert.Equal({"2.5"}, ReadLines("SELECT [NumericAnswer] FROM [PurchaseOrderAnswer]"))
+    End Sub
+
+    <Fact>
     Public Sub SyncedPurchaseOrderLines_PutTheirWarehousesOnOrderRight()
         ' An entered order wanting six more of the product, a cancelled one wanting seven; the warehouse says ninety-nine on order.
         Dim lWarehouseID As Long = Insert("INSERT INTO [WMS_Warehouse] ([Code], [Description]) VALUES ('WH1', 'WH1')", Nothing)
