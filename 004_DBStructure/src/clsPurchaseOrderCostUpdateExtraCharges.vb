@@ -243,7 +243,7 @@ Public Class clsPurchaseOrderCostUpdateExtraCharges
                 sSQL &= "  " & .PurchaseOrderCostUpdateID
                 sSQL &= ", " & .CreditorInvoiceID
                 sSQL &= ", " & .ExtraChargeID
-                sSQL &= ", " & .ChargeAmount
+                sSQL &= ", " & Convert.ToString(.ChargeAmount, System.Globalization.CultureInfo.InvariantCulture)
                 sSQL &= ", " & .ApportionMethodID
                 sSQL &= " ) "
             End With
@@ -272,7 +272,7 @@ Public Class clsPurchaseOrderCostUpdateExtraCharges
                 sSQL &= "  [PurchaseOrderCostUpdateID] = " & .PurchaseOrderCostUpdateID
                 sSQL &= ", [CreditorInvoiceID] = " & .CreditorInvoiceID
                 sSQL &= ", [ExtraChargeID] = " & .ExtraChargeID
-                sSQL &= ", [ChargeAmount] = " & .ChargeAmount
+                sSQL &= ", [ChargeAmount] = " & Convert.ToString(.ChargeAmount, System.Globalization.CultureInfo.InvariantCulture)
                 sSQL &= ", [ApportionMethodID] = " & .ApportionMethodID
                 sSQL &= " WHERE "
                 sSQL &= " [ID] "
