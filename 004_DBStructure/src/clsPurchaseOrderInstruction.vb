@@ -418,7 +418,7 @@ Public Class clsPurchaseOrderInstruction
 						' The ByRef ID, code and description are only overwritten on a single
 						' match, so the caller keeps its own input on any False result.
 						sCode = dtsCheck.Tables(0).Rows(0).Item("Code")
-						sDescription = dtsCheck.Tables(0).Rows(0).Item("Description")
+						sDescription = dtsCheck.Tables(0).Rows(0).Item("Description").ToString()
 						lID = dtsCheck.Tables(0).Rows(0).Item("ID")
 						Return True
 					End If
