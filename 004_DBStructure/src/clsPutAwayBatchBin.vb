@@ -234,7 +234,7 @@ Public Class clsPutAwayBatchBin
 				sSQL += " WHERE "
 				sSQL += " [ID] "
 				sSQL += " = "
-				sSQL += .ID
+				sSQL += " " & .ID
 
 			End With
 
@@ -609,6 +609,7 @@ Public Class clsPutAwayBatchBin
 				sSQL += "    AND ([WMS_ProdWHBatchBin].[MfgDate] = [PackLines].[MfgDate] "
 				sSQL += "        OR ([WMS_ProdWHBatchBin].[MfgDate] IS NULL AND [PackLines].[MfgDate] IS NULL)) "
 				sSQL += "    AND [WMS_ProdWHBatchBin].[BinLocationID] = " & typPutAway.BinLocationID & vbNewLine
+				sSQL += "    AND [WMS_ProdWHBatchBin].[StockNotesID] = 0 " & vbNewLine
 				sSQL += "    ) " & vbNewLine
 				sSQL += " UPDATE WMS_Package SET IsReserved = 1 WHERE ID = " & typPutAway.BatchBins(iRow).PackageID & vbNewLine
 
@@ -620,6 +621,7 @@ Public Class clsPutAwayBatchBin
 				sSQL += " AND BinLocationID = " & typPutAway.BinLocationID
 				sSQL += " AND Serial_Batch = " & typConnection.dbcConnector.Str2SQL(typPutAway.BatchBins(iRow).SerialBatch)
 				sSQL += " AND GradeID = " & typPutAway.BatchBins(iRow).GradeID
+				sSQL += " AND StockNotesID = " & typPutAway.BatchBins(iRow).StockNotesID
 
 				' Year 1 is the DateTime default, meaning no date was set, so it matches a NULL
 				' column.
