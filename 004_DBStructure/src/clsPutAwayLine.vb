@@ -27,6 +27,7 @@ Public Class clsPutAwayLine
                         typWMS_PutAwayLine.StockQty = .Item("StockQty")
                         typWMS_PutAwayLine.PickedQty = .Item("PickedQty")
                         typWMS_PutAwayLine.PutAwayID = .Item("PutAwayID")
+                        typWMS_PutAwayLine.PrincipalID = .Item("PrincipalID")
                     End With
                 End If
             End If
@@ -220,6 +221,7 @@ Public Class clsPutAwayLine
                         typWMS_PutAwayLine.StockQty = oRow.Item("StockQty")
                         typWMS_PutAwayLine.PickedQty = oRow.Item("PickedQty")
                         typWMS_PutAwayLine.PutAwayID = oRow.Item("PutAwayID")
+                        typWMS_PutAwayLine.PrincipalID = oRow.Item("PrincipalID")
                         lstWMS_PutAwayLines.Add(typWMS_PutAwayLine)
                     Next
                 End With

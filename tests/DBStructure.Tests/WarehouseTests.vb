@@ -335,6 +335,8 @@ Public Class WarehouseTests
         Dim sMessages As String = Why()
         Assert.True(bSuggested AndAlso sMessages.Trim = "", sMessages)
         Assert.Equal("BOLT:15", String.Join(";", typPutAway.Lines.Select(Function(typLine) CStr(Scalar("SELECT [Code] FROM [Product] WHERE [ID] = @ID", New Hashtable From {{"@ID", typLine.ProductID}})) & ":" & typLine.StockQty)))
+        ' The line keeps its stock's principal, which its save writes.
+        Assert.Equal({_lPrincipalID}, typPutAway.Lines.Select(Function(typLine) typLine.PrincipalID))
         ' All of it to the other bin, the only one it can go to.
         Assert.Equal(lBin2 & ":15", String.Join(";", typPutAway.BatchBins.Select(Function(typBin) typBin.BinLocationID & ":" & typBin.PickedQty)))
         Assert.Equal("", gchlHandler.GetMessageHistory())
