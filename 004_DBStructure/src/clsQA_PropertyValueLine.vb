@@ -140,11 +140,11 @@ Public Class clsQA_PropertyValueLine
                     typQA_PropertyValueLine.ValueNumber = Val(typRow.Item("ValueNumber").ToString)
                     typQA_PropertyValueLine.ValueNotes = typRow.Item("ValueNotes").ToString
                     ' These three columns come from LEFT JOINs and are null when no master
-                    ' property or category matches. CStr of a null throws, so the catch
-                    ' returns the object with only the fields above filled in.
-                    typQA_PropertyValueLine._CategoryText = CStr(typRow.Item("CategoryText"))
-                    typQA_PropertyValueLine._Property = CStr(typRow.Item("Property"))
-                    typQA_PropertyValueLine._Description = CStr(typRow.Item("Description"))
+                    ' property or category matches. ToString of a null gives an empty string,
+                    ' so such rows still load.
+                    typQA_PropertyValueLine._CategoryText = typRow.Item("CategoryText").ToString
+                    typQA_PropertyValueLine._Property = typRow.Item("Property").ToString
+                    typQA_PropertyValueLine._Description = typRow.Item("Description").ToString
                     typRow = Nothing
             End Select
         Catch Ex As Exception
