@@ -2,12 +2,13 @@ Public Class clsQuestionBox
     Public Shared Function Load(ByVal sMessage As String, ByVal bShowCancel As Boolean, _
                                 ByVal sHeading As String, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars, ByVal ParamArray sButtonText() As String) As Integer
         Dim iButton As Integer
+        Dim oQuestionBox As frmQuestionBox = Nothing
         Try
             ' With no button texts the dialog is never shown and -1 is returned. After an
             ' exception the result is 0.
             If sButtonText.Length = 0 Then Return -1
             Dim iLeft As Integer = 10
-            Dim oQuestionBox As New frmQuestionBox
+            oQuestionBox = New frmQuestionBox
             oQuestionBox.ConnectionObject = typConnection
             oQuestionBox.Size = New Size(300, 150)
             oQuestionBox.Text = sHeading
@@ -42,9 +43,12 @@ Public Class clsQuestionBox
             oQuestionBox.ShowDialog()
             ' ButtonResponse is read once the modal dialog has closed.
             iButton = oQuestionBox.ButtonResponse
+            oQuestionBox.Dispose()
             oQuestionBox = Nothing
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+        Finally
+            If oQuestionBox IsNot Nothing Then oQuestionBox.Dispose()
         End Try
         Return iButton
     End Function
