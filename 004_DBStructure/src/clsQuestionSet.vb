@@ -75,7 +75,7 @@ Public Class clsQuestionSet
             ' If no transaction could be started, return without rolling back or reporting, since
             ' nothing ran.
             If typConnection.dbcConnector.BeginTransaction = False Then Return False
-            blnRet = typConnection.dbcConnector.ExecSQL(sSQL)
+            blnRet = typConnection.dbcConnector.ExecTransaction(sSQL)
 
             If blnRet = True Then
                 ' Lines are deleted and re-inserted inside this same transaction. They are only
