@@ -89,8 +89,6 @@ Public Class clsRMS_Transfers
       'Descendants
       If typRMS_Transfers.Descendants = Descendants.All_Records Or
          typRMS_Transfers.Descendants = Descendants.Multiple_Locations_Selected Then
-        'TransferStatus
-        sSQL &= GetSQL_Update_TransferStatus(typRMS_Transfers, True, typConnection)
         'RMS_Records
         If typRMS_Transfers.Status = eRMS_TransferStatus.Complete3 Or
            typRMS_Transfers.Status = eRMS_TransferStatus.Complete1 Or
@@ -99,6 +97,8 @@ Public Class clsRMS_Transfers
         End If
         'Transactions
         sSQL &= clsRMS_Transactions.GetSQL_Insert_Transfer_Transactions(CType(typRMS_Transfers._TransactionType + 100, eRMS_TransactionType), CStr(typRMS_Transfers.ID), typConnection)
+        'TransferStatus
+        sSQL &= GetSQL_Update_TransferStatus(typRMS_Transfers, True, typConnection)
       End If
       'Execute and Commit
       bInsertUpdate = typConnection.dbcConnector.ExecTransaction(sSQL)
