@@ -534,6 +534,9 @@ Public Class clsRecordLock
 			End If
 			If bReturn Then
 				bReturn = typConnection.dbcConnector.ExecTransaction(sSQL.ToString())
+				If Not bReturn And Not bWithinTxn Then
+					typConnection.dbcConnector.RollbackTransaction()
+				End If
 			End If
 			If bReturn And Not bWithinTxn Then
 				bReturn = typConnection.dbcConnector.CommitTransaction()
