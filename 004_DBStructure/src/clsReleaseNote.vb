@@ -21,11 +21,11 @@ Public Class clsReleaseNote
         Dim tRow As DataRow
 
         Try
-            ' Only the True and False results are handled. Any other result leaves the returned
-            ' entity at its defaults without reporting anything.
+            ' An empty dataset leaves the returned entity at its defaults without reporting
+            ' anything. Any result other than True or False is reported as an error.
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType.[True]
-                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                    ' No row: the entity stays at its defaults.
                 Case TrueFalseErrorType.[False]
                     ' If iRow is past the last row, this throws before any field is set, the Catch
                     ' reports it, and a default entity is returned.
@@ -48,6 +48,8 @@ Public Class clsReleaseNote
                     resReleaseNote.LPTaskURL = tRow("LPTaskURL").ToString()
                     resReleaseNote.LANTAVIASupportNo = tRow("LANTAVIASupportNo").ToString()
                     tRow = Nothing
+                Case Else
+                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
             End Select
 
         Catch ex As Exception
