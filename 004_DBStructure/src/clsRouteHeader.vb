@@ -586,7 +586,7 @@ Public Class clsRouteHeader
 
                 ' A to depot equal to the from depot adds no ToDepotID filter, matching the
                 ' local branch, which has no ToDepotID column.
-                If Val(sSearch2) > 0 And sSearch2 <> sSearch1 Then
+                If Val(sSearch1) > 0 And Val(sSearch2) > 0 And sSearch2 <> sSearch1 Then
                     sSQL = sSQL & " AND ToDepotID = " & CLng(Val(sSearch2))
                 End If
             End If
