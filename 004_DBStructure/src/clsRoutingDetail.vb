@@ -307,7 +307,7 @@ Public Class clsRoutingDetail
       End If
       UpdateMFG_RoutingDetail = bolUpdateMFG_RoutingDetail
     Catch ex As Exception
-      typConnection.dbcConnector.RollbackTransaction
+      If Not bWithinTxn Then typConnection.dbcConnector.RollbackTransaction
       typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod().Name, ex, vbOKOnly + vbCritical)
     End Try
   End Function
@@ -417,11 +417,11 @@ Public Class clsRoutingDetail
         strSQL &= "  " & CStr(.BOMID)
         strSQL &= ", " & sSQL_IssueNo
         strSQL &= ", " & CInt(.DefaultEntry)
-        strSQL &= ", " & CStr(.BatchSize)
+        strSQL &= ", " & .BatchSize.ToString(System.Globalization.CultureInfo.InvariantCulture)
         strSQL &= ", " & CStr(.WarehouseID)
         strSQL &= ", " & CStr(.FGWarehouseID)
-        strSQL &= ", " & CStr(.BudgetHours)
-        strSQL &= ", " & CStr(.BudgetAmount)
+        strSQL &= ", " & .BudgetHours.ToString(System.Globalization.CultureInfo.InvariantCulture)
+        strSQL &= ", " & .BudgetAmount.ToString(System.Globalization.CultureInfo.InvariantCulture)
         strSQL &= ", " & CInt(.DebitMaterial)
         strSQL &= ", " & CInt(.CreditFinishedGoods)
         strSQL &= ", " & typConnection.dbcConnector.Str2SQL(.Notes)
@@ -451,11 +451,11 @@ Public Class clsRoutingDetail
         strSQL &= "  [BOMID] = " & CStr(.BOMID)
         strSQL &= ", [IssueNo] = " & CStr(.IssueNo)
         strSQL &= ", [DefaultEntry] = " & CInt(.DefaultEntry)
-        strSQL &= ", [BatchSize] = " & CStr(.BatchSize)
+        strSQL &= ", [BatchSize] = " & .BatchSize.ToString(System.Globalization.CultureInfo.InvariantCulture)
         strSQL &= ", [WarehouseID] = " & CStr(.WarehouseID)
         strSQL &= ", [FGWarehouseID] = " & CStr(.FGWarehouseID)
-        strSQL &= ", [BudgetHours] = " & CStr(.BudgetHours)
-        strSQL &= ", [BudgetAmount] = " & CStr(.BudgetAmount)
+        strSQL &= ", [BudgetHours] = " & .BudgetHours.ToString(System.Globalization.CultureInfo.InvariantCulture)
+        strSQL &= ", [BudgetAmount] = " & .BudgetAmount.ToString(System.Globalization.CultureInfo.InvariantCulture)
         strSQL &= ", [DebitMaterial] = " & CInt(.DebitMaterial)
         strSQL &= ", [CreditFinishedGoods] = " & CInt(.CreditFinishedGoods)
         strSQL &= ", [Notes] = " & typConnection.dbcConnector.Str2SQL(.Notes)
@@ -883,6 +883,7 @@ Public Class clsRoutingDetail
         sSQL &= " AND MFG_RoutingDetail.Active = " & YesNoType.Y_Yes
         Dim dtsDefultCheck As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
         If typConnection.dbcConnector.DatasetIsEmpty(dtsDefultCheck) = TrueFalseErrorType.Error_Occured Then Return False
+        If typConnection.dbcConnector.DatasetIsEmpty(dtsDefultCheck) = TrueFalseErrorType.True_Renamed Then Return True
 
         'Step 2. 
         'for each routing, duplicate the routing and all child lines
@@ -991,7 +992,7 @@ Public Class clsRoutingDetail
           Case AdvancedTextBox.eSearchField.sSearchCode
             sSQL &= " [Name] = " & chlHandler.DatabaseObject.Str2SQL(sCode)
           Case AdvancedTextBox.eSearchField.sSearchDesc
-            sSQL &= " [ID] = 0 "
+            sSQL &= " MFG_RoutingDetail.[ID] = 0 "
         End Select
       End If
       Dim dtsDetails As DataSet = chlHandler.DatabaseObject.GetDataSet(sSQL)

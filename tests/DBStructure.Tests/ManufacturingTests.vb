@@ -419,6 +419,23 @@ Public Class ManufacturingTests
     End Sub
 
     <Fact>
+    Public Sub Routing_SavedUnderACommaDecimalCulture_KeepsItsFractionalSizeAndHours()
+        Dim lAssembly As Long = Insert("INSERT INTO [MFG_WorkCentre] ([Code], [Description]) VALUES ('ASSY', 'Assembly')")
+        Dim typRouting As New cls_MFG_RoutingDetail With {.BOMID = 7, .BatchSize = 2.5D, .BudgetHours = 1.75D,
+            .OperationLines = {New cls_MFG_RoutingOperation With {.OperationNo = 10, .WorkCentreID = lAssembly, .OperationDesc = "Weld", .SetupHours = 0.5D, .FabricationHours = 1.25D, .Quantity = 2.5}}}
+        Dim culSaved As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.True(DBStructure.clsRoutingDetail.InsertMFG_RoutingDetail(typRouting, gtypConnection), gchlHandler.GetMessageHistory())
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culSaved
+        End Try
+        Dim drwRouting As DataRow = gtypConnection.dbcConnector.GetDataSet("SELECT [BatchSize], [BudgetHours] FROM [MFG_RoutingDetail]").Tables(0).Rows.Cast(Of DataRow).Single
+        Dim drwOperation As DataRow = gtypConnection.dbcConnector.GetDataSet("SELECT [SetupHours], [FabricationHours], [Quantity] FROM [MFG_RoutingOperation]").Tables(0).Rows.Cast(Of DataRow).Single
+        Assert.Equal({2.5D, 1.75D, 0.5D, 1.25D, 2.5D}, {CDec(drwRouting(0)), CDec(drwRouting(1)), CDec(drwOperation(0)), CDec(drwOperation(1)), CDec(drwOperation(2))})
+    End Sub
+
+    <Fact>
     Public Sub JobPartsUsed_NotPicked_AreTakenFromTheFirstBinAndThenTheNext()
         With gtypConnection.dbcConnector
             Dim lLeg As Long = AddProduct("LEG", False)
