@@ -1,6 +1,7 @@
 Imports LANTAVIA.Entities
 Imports LANTAVIA.Interfaces
 Imports LANTAVIA.Enums
+Imports System.Globalization
 
 Public Class clsRoutingOperation
 
@@ -112,19 +113,19 @@ Public Class clsRoutingOperation
                 sSQL &= "  " & .OperationNo
                 sSQL &= ", " & .WorkCentreID
                 sSQL &= ", " & typConnection.dbcConnector.Str2SQL(.OperationDesc)
-                sSQL &= ", " & .SetupHours
-                sSQL &= ", " & .FabricationHours
+                sSQL &= ", " & .SetupHours.ToString(CultureInfo.InvariantCulture)
+                sSQL &= ", " & .FabricationHours.ToString(CultureInfo.InvariantCulture)
                 sSQL &= ", " & .RoutingDetailID
                 sSQL &= ", " & .BOMNodeID
                 sSQL &= ", " & .ProductID
-                sSQL &= ", " & .Quantity
+                sSQL &= ", " & .Quantity.ToString(CultureInfo.InvariantCulture)
                 sSQL &= ", " & typConnection.dbcConnector.Str2SQL(.ProductDesc)
-                sSQL &= ", " & .ProcessUnitCost
-                sSQL &= ", " & .ProcessTotalCost
+                sSQL &= ", " & .ProcessUnitCost.ToString(CultureInfo.InvariantCulture)
+                sSQL &= ", " & .ProcessTotalCost.ToString(CultureInfo.InvariantCulture)
                 sSQL &= ", " & typConnection.dbcConnector.Str2SQL(.DrawingReference)
-                sSQL &= ", " & .UnitLength
-                sSQL &= ", " & .UnitWidth
-                sSQL &= ", " & .UnitCount
+                sSQL &= ", " & .UnitLength.ToString(CultureInfo.InvariantCulture)
+                sSQL &= ", " & .UnitWidth.ToString(CultureInfo.InvariantCulture)
+                sSQL &= ", " & .UnitCount.ToString(CultureInfo.InvariantCulture)
                 sSQL &= ", " & .OperationTypeID
                 sSQL &= ", " & .CommentID
                 sSQL &= ", " & typConnection.dbcConnector.Str2SQL(.BlockText)
@@ -153,19 +154,19 @@ Public Class clsRoutingOperation
                 sSQL &= "  [OperationNo] = " & .OperationNo
                 sSQL &= ", [WorkCentreID] = " & .WorkCentreID
                 sSQL &= ", [OperationDesc] = " & typConnection.dbcConnector.Str2SQL(.OperationDesc)
-                sSQL &= ", [SetupHours] = " & .SetupHours
-                sSQL &= ", [FabricationHours] = " & .FabricationHours
+                sSQL &= ", [SetupHours] = " & .SetupHours.ToString(CultureInfo.InvariantCulture)
+                sSQL &= ", [FabricationHours] = " & .FabricationHours.ToString(CultureInfo.InvariantCulture)
                 sSQL &= ", [RoutingDetailID] = " & .RoutingDetailID
                 sSQL &= ", [BOMNodeID] = " & .BOMNodeID
                 sSQL &= ", [ProductID] = " & .ProductID
-                sSQL &= ", [Quantity] = " & .Quantity
+                sSQL &= ", [Quantity] = " & .Quantity.ToString(CultureInfo.InvariantCulture)
                 sSQL &= ", [ProductDesc] = " & typConnection.dbcConnector.Str2SQL(.ProductDesc)
-                sSQL &= ", [ProcessUnitCost] = " & .ProcessUnitCost
-                sSQL &= ", [ProcessTotalCost] = " & .ProcessTotalCost
+                sSQL &= ", [ProcessUnitCost] = " & .ProcessUnitCost.ToString(CultureInfo.InvariantCulture)
+                sSQL &= ", [ProcessTotalCost] = " & .ProcessTotalCost.ToString(CultureInfo.InvariantCulture)
                 sSQL &= ", [DrawingReference] = " & typConnection.dbcConnector.Str2SQL(.DrawingReference)
-                sSQL &= ", [UnitLength] = " & .UnitLength
-                sSQL &= ", [UnitWidth] = " & .UnitWidth
-                sSQL &= ", [UnitCount] = " & .UnitCount
+                sSQL &= ", [UnitLength] = " & .UnitLength.ToString(CultureInfo.InvariantCulture)
+                sSQL &= ", [UnitWidth] = " & .UnitWidth.ToString(CultureInfo.InvariantCulture)
+                sSQL &= ", [UnitCount] = " & .UnitCount.ToString(CultureInfo.InvariantCulture)
                 sSQL &= ", [OperationTypeID] =" & .OperationTypeID
                 sSQL &= ", [CommentID] = " & .CommentID
                 sSQL &= ", [BlockText] = " & typConnection.dbcConnector.Str2SQL(.BlockText)
