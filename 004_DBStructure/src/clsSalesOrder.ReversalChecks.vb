@@ -297,8 +297,8 @@ Partial Public Class clsSalesOrder
                 strSQL &= "FROM WMS_Package INNER JOIN SalesOrderPackage ON SalesOrderPackage.PackageID = WMS_Package.ID "
                 strSQL &= "WHERE SalesOrderPackage.SalesOrderID = " & typSalesOrder.ID
                 UpdateSalesOrderPackages = typConnection.dbcConnector.ExecTransaction(strSQL)
-            Else
-                ' Without a bin, packages created after despatch are removed. Their package
+            ElseIf bRemoveAfterDespPackages Then
+                ' Without a bin, and when asked, packages created after despatch are removed. Their package
                 ' numbers are freed first because that update finds them through WMS_Package.
                 ' Their lines are deleted before the packages themselves.
                 strSQL = " UPDATE WMS_PackageNumber SET StatusID = " & clsPackageNumberStatusVar.GetValue(ePackageNumberStatus.FREE, typConnection, LANTAVIA.Enums.ReturnTypes.ID) & vbNewLine
@@ -319,6 +319,8 @@ Partial Public Class clsSalesOrder
                 strSQL &= " WHERE SalesOrderPackage.SalesOrderID = " & typSalesOrder.ID & vbNewLine
                 strSQL &= " AND SalesOrderPackage.CreatedAfterDespatch = " & 1 & vbNewLine
                 UpdateSalesOrderPackages = typConnection.dbcConnector.ExecTransaction(strSQL)
+            Else
+                UpdateSalesOrderPackages = True
             End If
             ' Packages are un-despatched and unreserved. Each one moves to the bin of the stock
             ' row its batch details now point at, or keeps its current bin if none is linked. This
