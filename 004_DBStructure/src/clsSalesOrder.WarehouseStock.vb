@@ -299,7 +299,7 @@ Partial Public Class clsSalesOrder
             Else
                 bResult = CompleteTransaction(typConnection, sSQL)
             End If
-            bDatabaseError = bResult
+            bDatabaseError = Not bResult
 
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
