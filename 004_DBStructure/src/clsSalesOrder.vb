@@ -266,7 +266,10 @@ Partial Public Class clsSalesOrder
     Public Shared Function CreateBackOrder(typSalesOrder As cls_SalesOrder, typConnection As IConnectionVars) As String
         Dim strSalesOrderNo As String = ""
         Try
-            strSalesOrderNo = InsertSalesOrder(PopulateBackOrder(typSalesOrder, typConnection), False, False, False, True, typConnection, False)
+            Dim typBackOrder As cls_SalesOrder = PopulateBackOrder(typSalesOrder, typConnection)
+            If typBackOrder IsNot Nothing Then
+                strSalesOrderNo = InsertSalesOrder(typBackOrder, False, False, False, True, typConnection, False)
+            End If
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(MethodInfo.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try
@@ -441,6 +444,7 @@ Partial Public Class clsSalesOrder
 
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(MethodInfo.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+            typReturnValue = Nothing
         End Try
         Return (typReturnValue)
     End Function
