@@ -142,7 +142,7 @@ Public Class clsSalesOrderBulk
     Private Shared Function SaveOrderLines(ByVal typSalesOrder As cls_SalesOrder,
                                            ByVal typConnection As IConnectionVars) As Boolean
         Try
-            Dim blnPassed As Boolean
+            Dim blnPassed As Boolean = True
             Dim sSQL As String = ""
             Dim iCounter As Integer
 
@@ -297,7 +297,11 @@ Public Class clsSalesOrderBulk
                 'Can not delete last line of a transacion, so cancell the order
                 DeleteOrderLine = clsSalesOrder.CancelSalesOrder(typOrderLine.SalesOrderID, typConnection, True, True)
             Else
-                sSQL = clsSalesOrderLine.GetSQL_RollbackCommitments(typOrderLine.SalesOrderID, 0, typOrderLine._OrigProductUOMID, typConnection, True, False) & vbNewLine
+                sSQL = "SELECT OperationalStatusID FROM SalesOrder WHERE ID = " & typOrderLine.SalesOrderID
+                Dim rsStatus As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+                If typConnection.dbcConnector.DatasetIsEmpty(rsStatus) <> TrueFalseErrorType.False Then Exit Function
+                Dim lStatusID As Long = CLng(rsStatus.Tables(0).Rows(0).Item("OperationalStatusID"))
+                sSQL = clsSalesOrderLine.GetSQL_RollbackCommitments(typOrderLine.SalesOrderID, 0, lStatusID, typConnection, True, False) & vbNewLine
 
                 sSQL &= "DELETE FROM SalesOrderBatchDetail WHERE SalesOrderID = " & typOrderLine.ID & vbNewLine
                 sSQL &= "DELETE FROM SalesOrderLine WHERE ID = " & typOrderLine.ID
@@ -309,7 +313,7 @@ Public Class clsSalesOrderBulk
                 End If
                 ' Commitments are applied again only after the line is gone, and totals are
                 ' recalculated last, from the lines that remain.
-                If DeleteOrderLine Then DeleteOrderLine = clsSalesOrderLine.ReApplyCommittments(typOrderLine.SalesOrderID, typOrderLine._OrigProductUOMID, typConnection)
+                If DeleteOrderLine Then DeleteOrderLine = clsSalesOrderLine.ReApplyCommittments(typOrderLine.SalesOrderID, lStatusID, typConnection)
                 If DeleteOrderLine Then DeleteOrderLine = UpdateOrderTotals(typOrderLine.SalesOrderID, typConnection)
             End If
 
