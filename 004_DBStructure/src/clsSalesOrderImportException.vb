@@ -193,7 +193,7 @@ Public Class clsSalesOrderImportException
             sSQL &= ", [LogWhen] "
             sSQL &= ", [SalesOrderImportExceptionTypeID] "
             sSQL &= ", [IsExceptionCleared] "
-            sSQL &= " FROM [CustomerOrderImportExceptions] "
+            sSQL &= " FROM [SalesOrderImportExceptions] "
             sSQL &= sCondition
         Catch ex As Exception
             sSQL = "EXEC LogCriticalError '" & System.Reflection.MethodBase.GetCurrentMethod.Name & "'"
@@ -347,7 +347,7 @@ Public Class clsSalesOrderImportException
     Public Shared Sub PopulateAllSalesOrderImportExceptions(typConnection As Interfaces.IConnectionVars, typSalesOrder As Entities.cls_SalesOrder)
         Try
             Dim sSQL = ""
-            sSQL = GetSQL_SalesOrderImportExceptions(typConnection, " WHERE CustomerOrderID = " & typSalesOrder.ID)
+            sSQL = GetSQL_SalesOrderImportExceptions(typConnection, " WHERE SalesOrderID = " & typSalesOrder.ID)
 
             Dim dtsDataset As DataSet
             dtsDataset = typConnection.dbcConnector.GetDataSet(sSQL)
