@@ -99,14 +99,14 @@ Public Class clsSalesOrderLineAudit
                 ' The _Orig values are the "previous" side and the current properties the "new"
                 ' side. They are added unquoted, so each must render as a numeric literal. For
                 ' example, a price change from 10.5 to 12 gives ", 10.5, 12".
-                GetSQL_Insert_SalesOrderLineAudit += ", " & ._OrigUnitPrice
-                GetSQL_Insert_SalesOrderLineAudit += ", " & .UnitPrice
-                GetSQL_Insert_SalesOrderLineAudit += ", " & ._OrigQtyOrdered
-                GetSQL_Insert_SalesOrderLineAudit += ", " & .QtyOrdered
+                GetSQL_Insert_SalesOrderLineAudit += ", " & Convert.ToString(._OrigUnitPrice, System.Globalization.CultureInfo.InvariantCulture)
+                GetSQL_Insert_SalesOrderLineAudit += ", " & Convert.ToString(.UnitPrice, System.Globalization.CultureInfo.InvariantCulture)
+                GetSQL_Insert_SalesOrderLineAudit += ", " & Convert.ToString(._OrigQtyOrdered, System.Globalization.CultureInfo.InvariantCulture)
+                GetSQL_Insert_SalesOrderLineAudit += ", " & Convert.ToString(.QtyOrdered, System.Globalization.CultureInfo.InvariantCulture)
                 GetSQL_Insert_SalesOrderLineAudit += ", " & ._OrigProductUOMID
                 GetSQL_Insert_SalesOrderLineAudit += ", " & .ProductUOMID
-                GetSQL_Insert_SalesOrderLineAudit += ", " & ._OrigDiscPercentage
-                GetSQL_Insert_SalesOrderLineAudit += ", " & .DiscPercentage
+                GetSQL_Insert_SalesOrderLineAudit += ", " & Convert.ToString(._OrigDiscPercentage, System.Globalization.CultureInfo.InvariantCulture)
+                GetSQL_Insert_SalesOrderLineAudit += ", " & Convert.ToString(.DiscPercentage, System.Globalization.CultureInfo.InvariantCulture)
                 ' The user recorded is the one held by the handler for this connection, not one
                 ' taken from the order line.
                 GetSQL_Insert_SalesOrderLineAudit += ", " & typConnection.chlHandler.UserID
@@ -133,14 +133,14 @@ Public Class clsSalesOrderLineAudit
                 ' DateChange is the only value passed through Date2SQL. The rest are concatenated
                 ' as they stand.
                 GetSQL_Update_SalesOrderLineAudit += ", [DateChange] = " & typConnection.dbcConnector.Date2SQL(.DateChange)
-                GetSQL_Update_SalesOrderLineAudit += ", [PreviousPrice] = " & .PreviousPrice
-                GetSQL_Update_SalesOrderLineAudit += ", [NewPrice] = " & .NewPrice
-                GetSQL_Update_SalesOrderLineAudit += ", [PreviousOrdered] = " & .PreviousOrdered
-                GetSQL_Update_SalesOrderLineAudit += ", [OrderedQty] = " & .OrderedQty
+                GetSQL_Update_SalesOrderLineAudit += ", [PreviousPrice] = " & Convert.ToString(.PreviousPrice, System.Globalization.CultureInfo.InvariantCulture)
+                GetSQL_Update_SalesOrderLineAudit += ", [NewPrice] = " & Convert.ToString(.NewPrice, System.Globalization.CultureInfo.InvariantCulture)
+                GetSQL_Update_SalesOrderLineAudit += ", [PreviousOrdered] = " & Convert.ToString(.PreviousOrdered, System.Globalization.CultureInfo.InvariantCulture)
+                GetSQL_Update_SalesOrderLineAudit += ", [OrderedQty] = " & Convert.ToString(.OrderedQty, System.Globalization.CultureInfo.InvariantCulture)
                 GetSQL_Update_SalesOrderLineAudit += ", [PrevUOMID] = " & .PrevUOMID
                 GetSQL_Update_SalesOrderLineAudit += ", [UOMID] = " & .UOMID
-                GetSQL_Update_SalesOrderLineAudit += ", [PrevDiscountPrec] = " & .PrevDiscountPrec
-                GetSQL_Update_SalesOrderLineAudit += ", [DiscountPerc] = " & .DiscountPerc
+                GetSQL_Update_SalesOrderLineAudit += ", [PrevDiscountPrec] = " & Convert.ToString(.PrevDiscountPrec, System.Globalization.CultureInfo.InvariantCulture)
+                GetSQL_Update_SalesOrderLineAudit += ", [DiscountPerc] = " & Convert.ToString(.DiscountPerc, System.Globalization.CultureInfo.InvariantCulture)
                 GetSQL_Update_SalesOrderLineAudit += ", [UserID] = " & .UserID
                 GetSQL_Update_SalesOrderLineAudit += " WHERE "
                 GetSQL_Update_SalesOrderLineAudit += " [ID] "
