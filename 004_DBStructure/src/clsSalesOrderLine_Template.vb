@@ -774,13 +774,19 @@ ExitHere:
                                     If decUOMConvQty <> 0 Then
                                         ' Figures are held in stock units and divided into the
                                         ' line's unit. For example, SOH 120 with UOMConvQty 12
-                                        ' shows as 10. A zero conversion is skipped to avoid
-                                        ' division by zero.
+                                        ' shows as 10. A zero conversion gives zero figures to
+                                        ' avoid division by zero.
                                         decAvailQty_Conv = decAvailQty / decUOMConvQty
                                         decStockCommittedQty_Conv = decStockCommittedQty / decUOMConvQty
                                         decStockSOHQty_Conv = decStockSOHQty / decUOMConvQty
                                         decStockOnOrderQty_Conv = decStockOnOrderQty / decUOMConvQty
                                         decStocktakeQty_Conv = decStocktakeQty / decUOMConvQty
+                                    Else
+                                        decAvailQty_Conv = 0
+                                        decStockCommittedQty_Conv = 0
+                                        decStockSOHQty_Conv = 0
+                                        decStockOnOrderQty_Conv = 0
+                                        decStocktakeQty_Conv = 0
                                     End If
                                 End If
 
