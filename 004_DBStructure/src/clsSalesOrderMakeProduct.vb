@@ -382,8 +382,8 @@ Public Class clsSalesOrderMakeProduct
         intNewDeletedCount = 0
         intExistingDeletedCount = 0
 
-        ' The result starts as True and becomes False only on missing input, a Cancel answer or a
-        ' failed delete or cancel.
+        ' The result starts as True and becomes False only on missing input, a Cancel answer, a
+        ' failed delete or cancel, or an unexpected error.
         HasMakeProductBeenRemoved = True
 
         Try
@@ -569,6 +569,7 @@ Public Class clsSalesOrderMakeProduct
 
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            HasMakeProductBeenRemoved = False
         End Try
     End Function
 
@@ -854,6 +855,7 @@ Public Class clsSalesOrderMakeProduct
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsData)
                 Case TrueFalseErrorType.Error_Occured
                     typConnection.chlHandler.Err_Handler(MethodInfo.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                    CancelAssocMasterBatches = False
 
                 Case TrueFalseErrorType.Dataset_Has_Data
                     Dim strList As String = ""
@@ -885,7 +887,7 @@ Public Class clsSalesOrderMakeProduct
                         bParentFormIsNew = False
                         prgBar = Nothing
                         lblProgressInfo = Nothing
-                        CancelAssocMasterBatches = clsMasterBatch.CancelMasterBatch(lMasterBatchID, lParentFormID, typConnection, bParentFormIsNew, prgBar, lblProgressInfo)
+                        CancelAssocMasterBatches = clsMasterBatch.CancelMasterBatch(lMasterBatchID, lParentFormID, typConnection, bParentFormIsNew, prgBar, lblProgressInfo) AndAlso CancelAssocMasterBatches
                     Next
 
                 Case TrueFalseErrorType.Dataset_Is_Empty
@@ -979,12 +981,13 @@ Public Class clsSalesOrderMakeProduct
                 Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsData)
                     Case TrueFalseErrorType.Error_Occured
                         typConnection.chlHandler.Err_Handler(MethodInfo.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                        ChangeStatusOfAssocMasterBatches = False
 
                     Case TrueFalseErrorType.Dataset_Has_Data
 
                         For Each vRow As DataRowView In dtsData.Tables(0).DefaultView
                             ' Column 0 is the ID, the only column selected above.
-                            ChangeStatusOfAssocMasterBatches = clsMasterBatch.ConfirmMasterBatch(CLng(vRow(0)), typConnection, False)
+                            ChangeStatusOfAssocMasterBatches = clsMasterBatch.ConfirmMasterBatch(CLng(vRow(0)), typConnection, False) AndAlso ChangeStatusOfAssocMasterBatches
                         Next
 
                     Case TrueFalseErrorType.Dataset_Is_Empty
