@@ -168,6 +168,7 @@ Public Class clsSalesOrderPrice
       End With
     Catch ex As Exception
       typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+      Throw
     End Try
   End Sub
 
@@ -204,8 +205,9 @@ Public Class clsSalesOrderPrice
       Dim myAssemblyFile As Assembly
       Dim myTypesList As Type()
       Dim myFileName As New CommonFunctions()
-      ' When no pricing module is configured the path is empty, so LoadFile throws and the default
-      ' object created above is returned.
+      ' When no pricing module is configured the path is empty, and the default object created
+      ' above is returned.
+      If strDLL_FullPathName = "" Then Return objRetVal
       myAssemblyFile = [Assembly].LoadFile(strDLL_FullPathName)
 
       'Get a list of the types that exist in the assembly.
