@@ -70,6 +70,9 @@ Public Class clsSalesOrderPrint
     Private _iSelectedLineCount As Integer = 0
     Private _bMoreToCome As Boolean
     Private _bLineContinued As Boolean
+    Private _bCustProdDescDone As Boolean
+    Private _bProductDGDone As Boolean
+    Private _sRemainingInstructions As String = Nothing
     Private _iCurrPageHeight As Integer
 
     Private _typInvoice As cls_FMS_InvoiceHeader
@@ -621,12 +624,14 @@ Public Class clsSalesOrderPrint
                     Case -1
                         _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, _typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                     Case Else
-                        ' A NULL sum, meaning no matching receipts, leaves the balance at 0.
-                        ' Otherwise it is total minus received; for example, 100 minus 40 gives
-                        ' 60.
+                        ' A NULL sum, meaning no matching receipts, leaves the whole total
+                        ' outstanding. Otherwise it is total minus received; for example, 100
+                        ' minus 40 gives 60.
                         If Not IsDBNull(dtsCurrentBalance.Tables(0).Rows(0).Item("TotalReceived")) Then
                             _decInvoiceCurrentBalance = CDec(dtsCurrentBalance.Tables(0).Rows(0).Item("TotalReceived"))
                             _decInvoiceCurrentBalance = _typInvoice.TotalAmount - _decInvoiceCurrentBalance
+                        Else
+                            _decInvoiceCurrentBalance = _typInvoice.TotalAmount
                         End If
                 End Select
             Else
@@ -752,7 +757,7 @@ Public Class clsSalesOrderPrint
             Next
 
             'Get all the images on the page
-            clsPrinting.GetPrintingImages(_stbCurrentPage.ToString, _hstImages, _typConnection)
+            clsPrinting.GetPrintingImages(String.Join("", _sPages), _hstImages, _typConnection)
             ' Add the signature to the pdf
             If clsSignatureModule.SignatureModuleInstalled(_typConnection) Then
                 clsInvoice.SetInvoiceSignature(_typInvoice.ID, _hstImages, "INVOICE_SIGNATURE_" & _typInvoice.ID, _typConnection)
@@ -1250,6 +1255,8 @@ Public Class clsSalesOrderPrint
     ''' </summary>
     Private Function GetLines(ByVal iAvailable As Integer, ByRef iSectionHeight As Integer) As String
         Dim sResult As String = ""
+        Dim psMeasure As DevExpress.XtraPrinting.PrintingSystem = Nothing
+        Dim fntMeasure As Drawing.Font = Nothing
         Try
             Dim bNoZeroLines As Boolean
             Dim lProductID As Long
@@ -1303,11 +1310,13 @@ Public Class clsSalesOrderPrint
             sLine_HazD = GetReportXML("LineCustProdDetails", iLineHeight_HazD)
 
             ' Set up a print system graph to measure text with
-            grpGraph = (New DevExpress.XtraPrinting.PrintingSystem).Graph
+            psMeasure = New DevExpress.XtraPrinting.PrintingSystem
+            grpGraph = psMeasure.Graph
             With grpGraph
                 .PageUnit = DevExpress.Drawing.DXGraphicsUnit.Millimeter
 
                 wordWrapFont = New Drawing.Font("Arial", 10, FontStyle.Regular)
+                fntMeasure = wordWrapFont
             End With
 
             ' When PRINT_ZERO_QTY_LINES is No, invoice lines are filtered on NumField4 and sales
@@ -1333,7 +1342,7 @@ Public Class clsSalesOrderPrint
             ' The loop starts from the saved _iLineCounter. When it exits early, the counter still
             ' points at the unfinished line, so the next page restarts there.
             For _iLineCounter = _iLineCounter To _typInvoice.InvoiceLines.Length - 1
-                _iSelectedLineCount += 1
+                _iSelectedLineCount = _iLineCounter + 1
                 sTintNote = ""
                 ' typLine is Nothing when there are more invoice lines than sales order lines.
                 ' Every use below checks for that first.
@@ -1548,7 +1557,7 @@ Public Class clsSalesOrderPrint
                 End If
                 Dim iCustProdDescLineHeight As Integer = 0
 
-                stbLines.Append(GetCustProdDescLines(iAvailable, iHeight, iCustProdDescLineHeight))
+                If Not _bCustProdDescDone Then stbLines.Append(GetCustProdDescLines(iAvailable, iHeight, iCustProdDescLineHeight))
                 iSectionHeight += iCustProdDescLineHeight
                 iHeight += iCustProdDescLineHeight
                 iAvailable = iAvailable - iCustProdDescLineHeight
@@ -1558,10 +1567,11 @@ Public Class clsSalesOrderPrint
                 If _bMoreToCome Then
                     Exit For
                 End If
+                _bCustProdDescDone = True
 
                 ' Print the info for dangerous goods
                 iCustProdDescLineHeight = 0
-                stbLines.Append(GetProductDGLines(iAvailable, iHeight, iCustProdDescLineHeight))
+                If Not _bProductDGDone Then stbLines.Append(GetProductDGLines(iAvailable, iHeight, iCustProdDescLineHeight))
                 iSectionHeight += iCustProdDescLineHeight
                 iHeight += iCustProdDescLineHeight
                 iAvailable = iAvailable - iCustProdDescLineHeight
@@ -1569,10 +1579,12 @@ Public Class clsSalesOrderPrint
                 If _bMoreToCome Then
                     Exit For
                 End If
+                _bProductDGDone = True
 
                 ' Get the notes that are the actual line notes or the notes that spill onto another line
                 If _bLineContinued = True And _sRemainingNotes <> "" Then
                     sNotes = _sRemainingNotes
+                    _sRemainingNotes = ""
                 ElseIf _bLineContinued = False Then
                     sNotes = _typInvoice.InvoiceLines(_iLineCounter).Notes
                 End If
@@ -1641,9 +1653,10 @@ Public Class clsSalesOrderPrint
                                     ' ends.
                                     If iAvailable - dblLine < iLineHeight Then
                                         _sRemainingNotes = sNotes.Substring(iNoteIndex)
+                                        sNotes = sNotes.Substring(0, iNoteIndex)
                                         _bLineContinued = True
                                         _bMoreToCome = True
-                                        Exit For
+                                        Exit While
                                     End If
                                 End If
                             End If
@@ -1656,6 +1669,9 @@ Public Class clsSalesOrderPrint
                         iSectionHeight += dblLine
                         iHeight += dblLine
                         iAvailable -= dblLine
+                        If _bMoreToCome Then
+                            Exit For
+                        End If
                     End If
                 End If
 
@@ -1666,17 +1682,22 @@ Public Class clsSalesOrderPrint
                 iHeight += iBatchLineHeight
                 iAvailable = iAvailable - iBatchLineHeight
 
-                _bLineContinued = False
-
                 If _bMoreToCome Then
                     Exit For
                 End If
+
+                _bLineContinued = False
+                _bCustProdDescDone = False
+                _bProductDGDone = False
             Next
 
             sResult = stbLines.ToString
 
         Catch ex As Exception
             _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        Finally
+            If fntMeasure IsNot Nothing Then fntMeasure.Dispose()
+            If psMeasure IsNot Nothing Then psMeasure.Dispose()
         End Try
 
         Return sResult
@@ -1717,6 +1738,7 @@ Public Class clsSalesOrderPrint
                     ' If the row does not fit, the line is flagged as continued and nothing is
                     ' returned, so this row moves to the next page.
                     If iAvailable < iLineHeight Then
+                        _sRemainingNotes = _typInvoice.InvoiceLines(_iLineCounter).Notes
                         _bMoreToCome = True
                         _bLineContinued = True
                         Return sResult
@@ -1767,8 +1789,12 @@ Public Class clsSalesOrderPrint
                 End If
             End If
 
+            GetReportXML("LineDGDetails", iSectionHeight)
             If iAvailable < iSectionHeight Then
                 iSectionHeight = 0
+                _sRemainingNotes = _typInvoice.InvoiceLines(_iLineCounter).Notes
+                _bLineContinued = True
+                _bMoreToCome = True
                 Return ""
             End If
 
@@ -1856,6 +1882,8 @@ Public Class clsSalesOrderPrint
     ''' </summary>
     Private Function GetInstructionsLine(ByVal iAvailable As Integer, ByVal iSectionHeight As Integer) As String
         Dim stbLines As New StringBuilder
+        Dim psMeasure As DevExpress.XtraPrinting.PrintingSystem = Nothing
+        Dim fntMeasure As Drawing.Font = Nothing
         Try
             Dim sLine As String = ""
             Dim sSectionHeader As String = ""
@@ -1878,11 +1906,13 @@ Public Class clsSalesOrderPrint
             End If
 
             ' Set up a print system graph to measure text with
-            grpGraph = (New DevExpress.XtraPrinting.PrintingSystem).Graph
+            psMeasure = New DevExpress.XtraPrinting.PrintingSystem
+            grpGraph = psMeasure.Graph
             With grpGraph
                 .PageUnit = DevExpress.Drawing.DXGraphicsUnit.Millimeter
 
                 ctlLabel = New Drawing.Font("Arial", 10, FontStyle.Regular)
+                fntMeasure = ctlLabel
             End With
 
             sLine = GetReportXML("InstructionsLine", iLineSectionHeight, 0, dblInstructionsWidth)
@@ -1904,6 +1934,7 @@ Public Class clsSalesOrderPrint
             dblInstructionsHeight = 0
             iInstructionsPos = 0
             sInstructions = _typInvoice.TextField11
+            If _sRemainingInstructions IsNot Nothing Then sInstructions = _sRemainingInstructions
             dblInstructionsHeight = iLineSectionHeight
             Do While iInstructionsPos < sInstructions.Length And _bMoreToCome = False
                 'Find out the standard rows and the wrap segment which
@@ -1927,12 +1958,19 @@ Public Class clsSalesOrderPrint
                 dblInstructionsHeight = sngTextHeight
                 dblInstructionsWidth = sngTextWidth
 
-                ' If the text would run past the page, nothing is returned and _bMoreToCome is
-                ' set, so all the instructions move to a new page.
+                ' The first time the text would run past the page, nothing is returned and
+                ' _bMoreToCome is set, so all the instructions move to a new page. From then on
+                ' the part that fits is printed and the rest moves to the following page.
                 If iInstructionsPos < sInstructions.Length Then
                     If iAvailable - dblInstructionsHeight < 3 Then
                         _bMoreToCome = True
-                        Exit Try
+                        If _sRemainingInstructions Is Nothing Then
+                            _sRemainingInstructions = sInstructions
+                            Exit Try
+                        End If
+                        sInstructionsLine = sInstructions.Substring(0, iInstructionsPos)
+                        _sRemainingInstructions = sInstructions.Substring(iInstructionsPos)
+                        Exit Do
                     End If
                 Else
                     ' Once every character is consumed, the full text is printed in one piece.
@@ -1955,6 +1993,9 @@ Public Class clsSalesOrderPrint
             iSectionHeight = iSectionHeight + dblInstructionsHeight
         Catch ex As Exception
             _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+        Finally
+            If fntMeasure IsNot Nothing Then fntMeasure.Dispose()
+            If psMeasure IsNot Nothing Then psMeasure.Dispose()
         End Try
 
         Return stbLines.ToString
