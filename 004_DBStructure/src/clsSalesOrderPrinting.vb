@@ -46,6 +46,7 @@ Public Class clsSalesOrderPrinting : Implements IDisposable
     Private _iExtraChargesLineCounter As Integer
     Private _bMoreToCome As Boolean
     Private _bLineContinued As Boolean
+    Private _bCustProdDescDone As Boolean
     Private _iCurrPageHeight As Integer
     Private _typCustAddress As New cls_Address
     Private _typDestAddress As New cls_Address
@@ -80,7 +81,7 @@ Public Class clsSalesOrderPrinting : Implements IDisposable
                                            Optional pstPrinterSettings As System.Drawing.Printing.PrinterSettings = Nothing)
 
         Try
-            Dim typSalesOrderPrinting As New clsSalesOrderPrinting(lSalesOrderID, typConnection)
+            Dim typSalesOrderPrinting As New clsSalesOrderPrinting(lSalesOrderID, typConnection, typSalesOrder)
             ' Preview mode shows a preview when no printer settings are given; otherwise it prints
             ' straight to those settings.
             typSalesOrderPrinting.PrintDocument(True, typConnection, pstPrinterSettings)
@@ -165,7 +166,7 @@ Public Class clsSalesOrderPrinting : Implements IDisposable
                                            Optional typSalesOrder As cls_SalesOrder = Nothing) As Boolean
 
         Try
-            Dim typSalesOrderPrinting As New clsSalesOrderPrinting(lSalesOrderID, typConnection)
+            Dim typSalesOrderPrinting As New clsSalesOrderPrinting(lSalesOrderID, typConnection, typSalesOrder)
             ' Folder and file name are joined as given, so the folder must end with a path
             ' separator. True only means at least one page was built; an exception leaves the
             ' result False.
@@ -330,9 +331,11 @@ Public Class clsSalesOrderPrinting : Implements IDisposable
                 _stbCurrentPage.Append(GetLines(dPageHeight - _iCurrPageHeight - iFooterHeight, iLineHeight, typConnection))
                 _iCurrPageHeight += iLineHeight
                 iLineHeight = 0
-                _stbCurrentPage.Append(GetExtraCharges(dPageHeight - _iCurrPageHeight - iFooterHeight, iLineHeight, typConnection))
-                _iCurrPageHeight += iLineHeight
-                iLineHeight = 0
+                If Not _bMoreToCome Then
+                    _stbCurrentPage.Append(GetExtraCharges(dPageHeight - _iCurrPageHeight - iFooterHeight, iLineHeight, typConnection))
+                    _iCurrPageHeight += iLineHeight
+                    iLineHeight = 0
+                End If
                 ' The footer is built last so it sees whether this page overflowed. On pages that
                 ' are not final, the totals are replaced by the continuation text.
                 _stbCurrentPage.Append(GetFooter(iFooterHeight, typConnection))
@@ -349,9 +352,8 @@ Public Class clsSalesOrderPrinting : Implements IDisposable
                 _sPages(iCounter) = _stbCurrentPage.ToString
             Next
 
-            ' Images are collected only from the last page's markup. The header and footer repeat
-            ' on every page, so their images are found there.
-            Call clsPrinting.GetPrintingImages(_stbCurrentPage.ToString, _hstImages, typConnection)
+            ' Images are collected from every page's markup.
+            Call clsPrinting.GetPrintingImages(String.Join("", _sPages), _hstImages, typConnection)
 
             Dim pvPrintPreview As New Print_Preview.PrintPreview(False)
             If typConnection.chlHandler.SuppressMessages Then
@@ -750,6 +752,7 @@ Public Class clsSalesOrderPrinting : Implements IDisposable
                             iTextSize = iResult
 
                             If _bMoreToCome Then
+                                stbLineDetailsTemplate.Length -= sLineTemplate.Length
                                 Exit For
                             End If
 
@@ -848,10 +851,12 @@ Public Class clsSalesOrderPrinting : Implements IDisposable
                     End If
 
                     iCustProdDescHeight = 0
-                    stbLineDetailsTemplate.Append(GetCustProdDescLines(iAvailable, iLineY, iCustProdDescHeight, typConnection))
+                    If Not _bCustProdDescDone Then stbLineDetailsTemplate.Append(GetCustProdDescLines(iAvailable, iLineY, iCustProdDescHeight, typConnection))
                     iSectionHeight += iCustProdDescHeight
                     iLineY += iCustProdDescHeight
                     iAvailable -= iCustProdDescHeight
+                    If _bMoreToCome Then Exit For
+                    _bCustProdDescDone = True
 
                     ' On a continued line, the notes resume from the text left over. If none is
                     ' left, sLineNotes stays empty and no notes are drawn.
@@ -911,6 +916,13 @@ Public Class clsSalesOrderPrinting : Implements IDisposable
                                         _bLineContinued = True
                                         _bMoreToCome = True
 
+                                        stbLineDetailsTemplate.Append(sLineNotesTemplate)
+                                        stbLineDetailsTemplate.Replace("%LineY1%", iLineY)
+                                        stbLineDetailsTemplate.Replace("%LineHeight%", iTextSize)
+                                        stbLineDetailsTemplate.Replace("%LineNotes%",
+                                                                       HttpUtility.HtmlEncode(sLineNotes.Substring(0, iLineNoteLastCharIndex)))
+                                        iSectionHeight += iTextSize
+
                                         Exit For
                                     End If
                                 End If
@@ -923,6 +935,7 @@ Public Class clsSalesOrderPrinting : Implements IDisposable
 
                             stbLineDetailsTemplate.Replace("%LineNotes%",
                                                            HttpUtility.HtmlEncode(sLineNotes))
+                            _sRemainingNotes = ""
 
                             iSectionHeight += iTextSize
                             iLineY += iTextSize
@@ -939,7 +952,10 @@ Public Class clsSalesOrderPrinting : Implements IDisposable
                     iAvailable -= iBatchHeight
 
                     ' Cleared after the batches so the next line gets its detail row.
-                    _bLineContinued = False
+                    If Not _bMoreToCome Then
+                        _bLineContinued = False
+                        _bCustProdDescDone = False
+                    End If
 
                     If _bMoreToCome Then
                         Exit For
@@ -947,6 +963,9 @@ Public Class clsSalesOrderPrinting : Implements IDisposable
                 End If
 
             Next
+
+            fontLineNotes.Dispose()
+            ps.Dispose()
 
             sResult = stbLineDetailsTemplate.ToString
 
@@ -997,6 +1016,7 @@ Public Class clsSalesOrderPrinting : Implements IDisposable
                     ' Without room, nothing is printed and the line is marked continued, so the
                     ' description is retried on the next page.
                     If iAvailable < iCustProdDescHeight Then
+                        _sRemainingNotes = _typSalesOrder.SalesOrderLines(_iLineCounter).Comment
                         _bMoreToCome = True
                         _bLineContinued = True
                         Exit Try
