@@ -23,7 +23,7 @@ Public Class clsSalesOrderProFormaInvoice
 
     ''' <summary>
     ''' These Shared fields live across instances. _bReprinted is set by each PrintProFormaInvoice
-    ''' call and read later in GetHeader. The PDF path never sets it, so a PDF keeps the last value.
+    ''' call and read later in GetHeader. The PDF path clears it before building the document.
     ''' </summary>
     Private Shared _bReprinted As Boolean
 
@@ -103,6 +103,7 @@ Public Class clsSalesOrderProFormaInvoice
 
     Public Shared Function PrintProFormaInvoiceToPDF(lSalesOrderID As Long, sPdfOutputFolder As String, sFilename As String, typConnection As IConnectionVars, Optional bIsQuote As Boolean = False, Optional typSalesOrder As cls_SalesOrder = Nothing) As Boolean
         Try
+            _bReprinted = False
             If bIsQuote Then
                 typSalesOrder = clsSalesOrder_Quote.GetSalesOrder(lSalesOrderID, typConnection, False)
             End If
@@ -612,7 +613,8 @@ Public Class clsSalesOrderProFormaInvoice
             Dim szLineDetail As SizeF
             Dim szNote As SizeF
 
-            Dim dgMeasure As BrickGraphics = New PrintingSystem().Graph
+            Dim psMeasure As New PrintingSystem()
+            Dim dgMeasure As BrickGraphics = psMeasure.Graph
             dgMeasure.PageUnit = DevExpress.Drawing.DXGraphicsUnit.Millimeter
             Dim fntLineDetail As Font = New Font("Arial", 10, FontStyle.Regular)
             Dim fntNote As Font = New Font("Arial", 10, FontStyle.Regular)
@@ -743,15 +745,17 @@ Public Class clsSalesOrderProFormaInvoice
                     iSectionHeight += iLineExtraSectionHeight
                     yLinePosition += iLineExtraSectionHeight
                     iAvailable -= iLineExtraSectionHeight
+                    If _bMoreToCome Then Exit For
 
 
                     ' A row carried over from the previous page prints only the note text that did
                     ' not fit there. A new row takes its Comment column.
                     If _bLineContinued And Not _sRemainingNotes = "" Then
                         sNotes = _sRemainingNotes
-                    ElseIf Not _bLineContinued Then
+                    Else
                         sNotes = _dtsOrderLines.Tables(0).Rows(_iLineCounter).Item("Comment").ToString
                     End If
+                    _sRemainingNotes = ""
 
                     If Not sNotes = "" Then
                         ' If not even the first note row fits, the whole note moves to the next
@@ -785,9 +789,10 @@ Public Class clsSalesOrderProFormaInvoice
                                     ' is kept for the next page. _bLineContinued makes that page
                                     ' show the continued label in place of the quantity.
                                     _sRemainingNotes = sNotes.Substring(iCharLoop)
+                                    sNotes = sNotes.Substring(0, iCharLoop)
                                     _bLineContinued = True
                                     _bMoreToCome = True
-                                    Exit For
+                                    Exit Do
                                 End If
                             End If
                         Loop
@@ -802,6 +807,7 @@ Public Class clsSalesOrderProFormaInvoice
                         iSectionHeight += dHeight
                         yLinePosition += dHeight
                         iAvailable -= dHeight
+                        If _bMoreToCome Then Exit For
 
                     End If
 
@@ -815,6 +821,10 @@ Public Class clsSalesOrderProFormaInvoice
                     If _bMoreToCome Then Exit For
                 End With
             Next _iLineCounter
+
+            fntLineDetail.Dispose()
+            fntNote.Dispose()
+            psMeasure.Dispose()
 
             sReturn = stbSection.ToString
         Catch ex As Exception
@@ -845,6 +855,7 @@ Public Class clsSalesOrderProFormaInvoice
                 If xmlNode.InnerText = sValueText.ToUpper Then
                     If Not xmlNode.Attributes("FONT-SIZE") Is Nothing Then
                         iFontSize = Val(xmlNode.Attributes("FONT-SIZE").Value)
+                        fntFont.Dispose()
                         fntFont = New Font("Arial", iFontSize, FontStyle.Regular)
                     End If
                     If Not xmlNode.Attributes("WIDTH") Is Nothing Then
