@@ -12,17 +12,18 @@ Public Class clsSalesOrderProduct
 
         Try
             Dim sbQuery As New Text.StringBuilder()
-            sbQuery.AppendLine("SELECT   [SalesOrder].[ID]")
+            sbQuery.AppendLine("SELECT DISTINCT [SalesOrder].[ID]")
             ' Joined with a hyphen, e.g. 1234 and 2 give 1234-2.
             sbQuery.AppendLine("       , [SalesOrder].[OrderNo] + '-' + [SalesOrder].[BackOrderNo] AS [OrderNo]")
             sbQuery.AppendLine("FROM   [SalesOrder]")
-            ' There is no DISTINCT, so an order with several matching outstanding lines is
-            ' returned once per line.
+            ' DISTINCT ensures an order with several matching outstanding lines is
+            ' returned only once.
             sbQuery.AppendLine("       INNER JOIN [SalesOrderLine] ON [SalesOrder].[ID] = [SalesOrderLine].[SalesOrderID]")
             sbQuery.AppendLine("       INNER JOIN [Param] [P_OperationalStatus] ON [SalesOrder].[OperationalStatusID] = [P_OperationalStatus].[ID]")
             sbQuery.AppendLine("WHERE [P_OperationalStatus].[NumField1] IN (1, 2)")    '1=New Order, 2=In Progress (excluding 'Abandoned', 'Complete' and 'Held')
-            ' An empty lstProductIDs produces "IN ()", which the database rejects; the handler
-            ' then runs and an empty list is returned.
+            ' An empty lstProductIDs would produce "IN ()", which the database rejects, so an
+            ' empty list is returned without querying.
+            If lstProductIDs.Count = 0 Then Return lstSalesOrders
             sbQuery.AppendLine(String.Format("      AND [SalesOrderLine].[ProductID] IN ({0})", String.Join(", ", lstProductIDs)))
             sbQuery.AppendLine("      AND [SalesOrderLine].[QtyOrdered] <> [SalesOrderLine].[QtyShipped]")
 
