@@ -162,7 +162,9 @@ Public Class clsSalesOrderTemplateSchedule
         If typSalesOrderTemplateSchedule.StartDate = Nothing Then Return True
 
         'Get the id to work out whether to insert or update
-        typSalesOrderTemplateSchedule.ID = GetSalesOrderTemplateSchedule(String.Format("WHERE SalesOrderTemplateID = {0}", typSalesOrderTemplateSchedule.SalesOrderTemplateID), typConnection).ID
+        Dim typExisting = GetSalesOrderTemplateSchedule(String.Format("WHERE SalesOrderTemplateID = {0}", typSalesOrderTemplateSchedule.SalesOrderTemplateID), typConnection)
+        If typExisting Is Nothing Then Return False
+        typSalesOrderTemplateSchedule.ID = typExisting.ID
 
         ' The lookup returns a new, empty entity when no row matches, so an ID of 0 means this
         ' template has no schedule yet and one is inserted.
@@ -336,7 +338,11 @@ Public Class clsSalesOrderTemplateSchedule
         Try
 
             Dim sSQL = GetSQL_SalesOrderTemplateSchedule(typConnection, sSearchClause)
-            Dim lstSalesOrderTemplateScheduleList = Populate_SalesOrderTemplateScheduleList(typConnection.dbcConnector.GetDataSet(sSQL), typConnection)
+            Dim dtsDataset = typConnection.dbcConnector.GetDataSet(sSQL)
+            Dim lstSalesOrderTemplateScheduleList = Populate_SalesOrderTemplateScheduleList(dtsDataset, typConnection)
+
+            ' A failed query returns Nothing so that it is not taken for "not found".
+            If lstSalesOrderTemplateScheduleList.Count = 0 AndAlso typConnection.dbcConnector.DatasetIsEmpty(dtsDataset) = TrueFalseErrorType.Error_ Then Return Nothing
 
             If lstSalesOrderTemplateScheduleList.Count > 0 Then
                 ' Only the first row is returned when the condition matches more than one.
@@ -351,8 +357,8 @@ Public Class clsSalesOrderTemplateSchedule
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
 
-        ' Nothing is returned only after an exception. A search that finds nothing returns an
-        ' empty entity instead.
+        ' Nothing is returned only after an exception or a failed query. A search that finds
+        ' nothing returns an empty entity instead.
         Return Nothing
 
     End Function
