@@ -104,7 +104,10 @@ Public Class clsSalesOrderTemplateScheduleDays
               ByVal typSalesOrderTemplateScheduleDays As cls_SalesOrderTemplateScheduleDays,
               ByVal typConnection As IConnectionVars) As Boolean
 
-        If GetSalesOrderTemplateScheduleDays(typSalesOrderTemplateScheduleDays.ID, typConnection).ID = 0 Then
+        Dim typExisting As cls_SalesOrderTemplateScheduleDays = GetSalesOrderTemplateScheduleDays(typSalesOrderTemplateScheduleDays.ID, typConnection)
+        If typExisting Is Nothing Then Return False
+
+        If typExisting.ID = 0 Then
             Return InsertSalesOrderTemplateScheduleDays(typSalesOrderTemplateScheduleDays, typConnection)
         Else
             Return UpdateSalesOrderTemplateScheduleDays(typSalesOrderTemplateScheduleDays, typConnection)
@@ -242,7 +245,8 @@ Public Class clsSalesOrderTemplateScheduleDays
 
     ''' <summary>
     ''' When several rows match, only the first is returned. When none match, a new empty object is
-    ''' returned. After a caught exception no Return runs, so the result is Nothing.
+    ''' returned. After a caught exception no Return runs, so the result is Nothing. An error from
+    ''' the emptiness check also gives Nothing.
     ''' </summary>
     Public Shared Function GetSalesOrderTemplateScheduleDays(ByVal sSearchClause As String, ByVal typConnection As IConnectionVars) As cls_SalesOrderTemplateScheduleDays
 
@@ -251,8 +255,14 @@ Public Class clsSalesOrderTemplateScheduleDays
 
             Dim lstSalesOrderTemplateScheduleDays As List(Of cls_SalesOrderTemplateScheduleDays)
 
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
+            If typConnection.dbcConnector.DatasetIsEmpty(dtsDataset) = TrueFalseErrorType.ErrorValue Then
+                typConnection.chlHandler.Err_Handler(MethodInfo.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                Return Nothing
+            End If
+
             lstSalesOrderTemplateScheduleDays = Populate_SalesOrderTemplateScheduleDaysList(
-                typConnection.dbcConnector.GetDataSet(sSQL), typConnection)
+                dtsDataset, typConnection)
 
             If lstSalesOrderTemplateScheduleDays.Count > 0 Then
                 Return lstSalesOrderTemplateScheduleDays(0)
