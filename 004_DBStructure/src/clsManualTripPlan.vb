@@ -244,10 +244,10 @@ Implements iGetDetails
                 sSQL &= ", " & .ToDepotID
                 sSQL &= ", " & .FleetID
                 sSQL &= ", " & .DriverID
-                sSQL &= ", " & .TotalKm
-                sSQL &= ", " & .EstimatedDrivingTime
-                sSQL &= ", " & .EstimatedOtherTime
-                sSQL &= ", " & .EstimatedTotalTripTime
+                sSQL &= ", " & .TotalKm.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL &= ", " & .EstimatedDrivingTime.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL &= ", " & .EstimatedOtherTime.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL &= ", " & .EstimatedTotalTripTime.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL &= ", " & .StatusID
                 sSQL &= ", " & .TimeZoneID
                 sSQL &= ", " & typConnection.dbcConnector.Date2SQL(.EstimatedStartDateTime)
@@ -301,10 +301,10 @@ Implements iGetDetails
                 sSQL &= ", [ToDepotID] = " & .ToDepotID
                 sSQL &= ", [FleetID] = " & .FleetID
                 sSQL &= ", [DriverID] = " & .DriverID
-                sSQL &= ", [TotalKm] = " & .TotalKm
-                sSQL &= ", [EstimatedDrivingTime] = " & .EstimatedDrivingTime
-                sSQL &= ", [EstimatedOtherTime] = " & .EstimatedOtherTime
-                sSQL &= ", [EstimatedTotalTripTime] = " & .EstimatedTotalTripTime
+                sSQL &= ", [TotalKm] = " & .TotalKm.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL &= ", [EstimatedDrivingTime] = " & .EstimatedDrivingTime.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL &= ", [EstimatedOtherTime] = " & .EstimatedOtherTime.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL &= ", [EstimatedTotalTripTime] = " & .EstimatedTotalTripTime.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL &= ", [StatusID] = " & .StatusID
                 sSQL &= ", [TimeZoneID] = " & .TimeZoneID
                 sSQL &= ", [EstimatedStartDateTime] = " & typConnection.dbcConnector.Date2SQL(.EstimatedStartDateTime)
