@@ -90,11 +90,11 @@ Partial Public Class clsBatchCard
                     If decQty > decCapacityBatchQty / 2 And decQty > 1 Then
                         decQty = decCapacityBatchQty - decQty
                     End If
-                    If decQty > 0.1 Then
+                    If decQty > 0.1 And iBatchCount < decFormulaQty / decCapacityBatchQty Then
                         iBatchCount = iBatchCount + 1
                     End If
                     decQty = decCapacityBatchQty
-                ElseIf decFormulaQty > typFMWorkCentre.MaxQuantity And typFMWorkCentre.MaxQuantity > 0 Then
+                ElseIf decFormulaQty > decCapacityBatchQty And typFMWorkCentre.MaxQuantity > 0 Then
                     'max qty has a value and the qty is larger than the max qty
 
                     'calculate number of batches 

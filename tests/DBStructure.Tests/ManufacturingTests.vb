@@ -117,6 +117,16 @@ Public Class ManufacturingTests
             Dim sLines As String = "SELECT [ProductID], [StdQuantity] FROM [VALLATRO_BatchCardLine] WHERE [BatchCardID] = @BatchCardID ORDER BY [ID]"
             Assert.Equal({lBase & "=80", lPigment & "=120"}, .GetDataSet(sLines, "Table", New Hashtable From {{"@BatchCardID", typCard.ID}}).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString & "=" & CDec(r(1)).ToString("0.###")))
             Assert.Equal({lResin & "=52.8", lSolvent & "=32"}, .GetDataSet(sLines, "Table", New Hashtable From {{"@BatchCardID", typSub.ID}}).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString & "=" & CDec(r(1)).ToString("0.###")))
+
+            ' The mixer set to make only full batches of 100 kg: the 60 kg of base a card for 150 kg of paint needs is one batch.
+            Assert.True(.ExecSQL("UPDATE [VALLATRO_FMWorkCentre] SET [MinQuantity] = 100, [MaxQuantity] = 100"))
+            Dim typCard2 As New cls_VALLATRO_BatchCard With {.BatchNumber = "B200", .FormulaID = lPaintFormula, .ProductID = lPaint, .Quantity = 150, .FormulaQty = 150, .UOMID = lKG,
+                                                             .WarehouseID = 5, .ScheduledDate = Today, ._CreateSubBatches = True, ._CreateAllLevels = True, .Formula = typCard.Formula}
+            dtvParts = DBStructure.clsBatchCardLine.InitialisePartsDataview(gtypConnection)
+            DBStructure.clsBatchCard.GetPartsList(typCard2, Nothing, dtvParts, typCard2.FormulaQty, Nothing, gtypConnection, False, False, Nothing)
+            typCard2.BatchLines = Enumerable.Range(0, dtvParts.Count).Select(Function(i) DBStructure.clsBatchCardLine.Populate_VALLATRO_BatchCardLine(dtvParts, gtypConnection, i)).ToArray
+            Assert.True(DBStructure.clsBatchCard.InsertVALLATRO_BatchCard(typCard2, Nothing, gtypConnection, False, False, bMakeThisTheTop:=True))
+            Assert.Equal({"B200-1"}, ReadLines("SELECT [BatchNumber] FROM [VALLATRO_BatchCard] WHERE [ParentBatchCardID] = @ID", , New Hashtable From {{"@ID", typCard2.ID}}))
         End With
     End Sub
 
