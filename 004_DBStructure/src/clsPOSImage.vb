@@ -152,10 +152,14 @@ Public Class clsPOSImage
             typConnection.dbcConnector.BeginTransaction()
             Dim sSQL As String = GetSQL_Insert_POSImage(typPOSImage, typConnection)
             bResult = typConnection.dbcConnector.ExecTransaction(sSQL)
+            typPOSImage.ID = typConnection.dbcConnector.Identity
+            typPOSImage.ReferenceTypeID = clsParamVar.GetClass(typConnection, "POS_ATTRIBUTE_REFERENCE", ReturnTypes.NumField1, ePOSAttributeReference.Image, False).ID
             'Save binding information
             For Each typBinding In typPOSImage.DataBindingList
-                ' Each binding is inserted as it is in DataBindingList, inside the open
+                ' Each binding is tied to the new image and inserted inside the open
                 ' transaction. Their results do not affect the commit.
+                typBinding.ReferenceID = typPOSImage.ID
+                typBinding.ReferenceTypeID = typPOSImage.ReferenceTypeID
                 clsPOSDataBinding.InsertPOSDataBinding(typBinding, typConnection)
             Next
             If bResult Then
