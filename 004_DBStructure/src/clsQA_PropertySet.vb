@@ -364,6 +364,8 @@ Public Class clsQA_PropertySet
                 Select Case eSearch
                     Case AdvancedTextBox.eSearchField.Code
                         SQL = SQL & " Code = " & chlHandler.DatabaseObject.Str2SQL(sCode)
+                    Case Else
+                        Return False
                 End Select
                 ' A lookup by code only matches active sets.
                 SQL = SQL & " AND Active = " & 1
