@@ -37,6 +37,8 @@ Public Class clsEmailLogHeader
                     Case AdvancedTextBox.eSearchField.SEARCH_CODE
                         sSQL = sSQL & " [RunningNo] = " & chlHandler.DatabaseObject.Str2SQL(sCode)
 
+                    Case Else
+                        Return False
                 End Select
             End If
 
