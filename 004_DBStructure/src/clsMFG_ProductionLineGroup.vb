@@ -350,6 +350,8 @@ Public Class clsMFG_ProductionLineGroup
                         Select Case eSearch
                             Case eSearchField.Code
                                 sSQL &= " [Code] = " & .Str2SQL(sCode)
+                            Case Else
+                                Return False
                         End Select
                     End With
             End Select
