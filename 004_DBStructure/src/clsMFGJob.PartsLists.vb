@@ -95,6 +95,8 @@ Partial Public Class clsMFGJob
                     Select Case eSearch
                         Case AdvancedTextBox.eSearchField.esfCode
                             strSQL = strSQL & " JobNumber = " & _dbcConnector.Str2SQL(sCode)
+                        Case Else
+                            Return False
                     End Select
             End Select
             dstDataSet = _dbcConnector.GetDataSet(strSQL)
