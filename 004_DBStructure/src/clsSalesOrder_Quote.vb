@@ -1091,6 +1091,8 @@ Public Class clsSalesOrder_Quote
         Select Case eSearch
           Case eSearchField.Code
             sSQLString &= " [OrderNo] = " & chlHandler.DatabaseObject.Str2SQL(sCode)
+          Case Else
+            Return False
         End Select
       End If
 
