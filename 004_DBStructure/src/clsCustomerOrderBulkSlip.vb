@@ -639,6 +639,8 @@ Public Class clsCustomerOrderBulkSlip
                 Select Case eSearch
                     Case eSearchField.Code
                         sSQL &= " [SlipNumber] = " & chlHandler.DatabaseObject.Str2SQL(sCode)
+                    Case Else
+                        Return False
                 End Select
 
                 'Search filter
