@@ -276,6 +276,8 @@ Public Class clsQuestion
                 Select Case eSearch
                     Case AdvancedTextBox.eSearchField.Code     'Code is the primary value (change to match your system)
                         sSQL &= " Code = " & chlHandler.DatabaseObject.Str2SQL(sCode)
+                    Case Else
+                        Return False
                 End Select
                 ' The enum is concatenated as its underlying number, which must match the
                 ' stored Active value.
