@@ -270,6 +270,7 @@ Partial Public Class clsCustomerOrder
                 sSQL = sSQL & " WHERE "
                 Select Case eSearch
                     Case AdvancedTextBox.eSearchField.ByCode : sSQL = sSQL & " [OrderNo] = " & chlHandler.DatabaseObject.Str2SQL(sCode)
+                    Case Else : Return False
                 End Select
 
                 ' Val gives 0 for non-numeric text, so the principal filter is skipped unless
