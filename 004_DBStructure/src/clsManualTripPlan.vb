@@ -618,6 +618,8 @@ Implements iGetDetails
                 Select Case eSearch
                     Case eSearchField.Code
                         sSQL &= " TripPlanNo = " & chlHandler.DatabaseObject.Str2SQL(sCode)
+                    Case Else
+                        Return False
                 End Select
                 ' Val reads the leading number, so "12abc" filters on driver 12, while 0 or text
                 ' with no leading number adds no driver filter. The invariant culture writes any
