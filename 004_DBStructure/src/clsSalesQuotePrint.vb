@@ -293,7 +293,7 @@ Public Class clsSalesQuotePrint
 				_sPages(i) = _stbCurrentPage.ToString
 			Next
 
-			clsPrinting.GetPrintingImages(_stbCurrentPage.ToString, _hstImages, typConnection)
+			clsPrinting.GetPrintingImages(String.Join("", _sPages), _hstImages, typConnection)
 
             ' Sets the printed flag after the pages are built. The current print therefore still
             ' has no reprint label, and later prints will show it.
