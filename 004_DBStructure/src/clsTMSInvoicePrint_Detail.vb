@@ -740,9 +740,8 @@ Public Class clsTMSInvoicePrint_Detail
 				_sPages(I) = _stbCurrentPage.ToString
 			Next
 
-			' After the numbering loop _stbCurrentPage holds the last page, so images are
-			' collected from that page's markup only.
-			clsPrinting.GetPrintingImages(_stbCurrentPage.ToString, _hstImages, _typConnection)
+			' Images are collected from every page's markup.
+			clsPrinting.GetPrintingImages(String.Join("", _sPages), _hstImages, _typConnection)
 
 
 			Dim ppPreview As New Print_Preview.PrintPreview(False)
