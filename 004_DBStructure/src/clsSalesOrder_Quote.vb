@@ -189,7 +189,7 @@ Public Class clsSalesOrder_Quote
       ' back before the header is written. Otherwise a new odometer reading is inserted only if
       ' one was entered (over 0). The fleet's odometer is then updated only if that insert
       ' succeeded.
-      If typSalesOrder._HasFleetDetails Then
+      If (bReturn = True Or bFinancialOnly = True) AndAlso typSalesOrder._HasFleetDetails Then
 
         If typSalesOrder.NumField1 = 0 Then
           bReturn = clsFleet.InsertFleet(typSalesOrder.Fleet, typConnection, True)
@@ -294,7 +294,7 @@ Public Class clsSalesOrder_Quote
         bReturn = True
       End If
 
-      If typSalesOrder._HasFleetDetails Then
+      If bReturn = True AndAlso typSalesOrder._HasFleetDetails Then
 
         If typSalesOrder.NumField1 = 0 Then
           bReturn = clsFleet.InsertFleet(typSalesOrder.Fleet, typConnection, True)
@@ -381,7 +381,11 @@ Public Class clsSalesOrder_Quote
       End If
 
     Catch ex As Exception
+      If bWithinTxn = False Then
+        typConnection.dbcConnector.RollbackTransaction()
+      End If
       typConnection.chlHandler.Err_Handler(THIS_METHOD, ex, MsgBoxStyle.Critical)
+      sReturn = ""
     End Try
 
     Return sReturn
