@@ -105,11 +105,14 @@ Public Class clsSelectionDetail
 
             dtsDataSet = typConnection.dbcConnector.GetDataSet(sSQL)
 
-            ' An eError result from DatasetIsEmpty falls to the Else branch the same way as an
-            ' empty result. The record is then inserted.
+            ' An eError result from DatasetIsEmpty is reported, and nothing is inserted or
+            ' updated.
             If typConnection.dbcConnector.DatasetIsEmpty(dtsDataSet) = TrueFalseErrorType.eFalse Then
                 ' If several rows share the pair, the first row returned supplies the ID.
                 typSelectionDetail.ID = dtsDataSet.Tables(0).Rows(0)(0)
+            ElseIf typConnection.dbcConnector.DatasetIsEmpty(dtsDataSet) = TrueFalseErrorType.eError Then
+                typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                Return False
             Else
                 typSelectionDetail.ID = 0
             End If
