@@ -104,11 +104,14 @@ Public Class clsSelectionHeader
                     ' Each line is relinked to the current header ID before saving, so lines
                     ' on a newly inserted header point at the new row.
                     .SelectionHeaderID = typSelectionHeader.ID
-                    clsSelectionDetail.UpdateOrAddSelectionDetail(typSelectionHeader.SelectionDetails(iLoop), typConnection)
+                    If Not clsSelectionDetail.UpdateOrAddSelectionDetail(typSelectionHeader.SelectionDetails(iLoop), typConnection) Then
+                        bSuccess = False
+                    End If
                     clsCommonFunctions.DebugWriteline("clsSelectionHeader(86) ok")
                 End With
             Next
         Catch ex As Exception
+            bSuccess = False
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
         Return bSuccess
