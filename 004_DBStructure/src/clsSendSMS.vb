@@ -25,10 +25,11 @@ Public Class clsSendSMS
                 typConnection.Dispose()
             Else
                 If Not EventLog.SourceExists("LANTAVIA") Then EventLog.CreateEventSource("LANTAVIA", "Application")
-                Dim evlEventLog As New EventLog("Application", ".", "LANTAVIA")
-                evlEventLog.WriteEntry(System.Reflection.MethodBase.GetCurrentMethod().Name & vbNewLine &
-                                       My.Application.Info.DirectoryPath & vbNewLine &
-                                       " Connection was already disposed", EventLogEntryType.Error)
+                Using evlEventLog As New EventLog("Application", ".", "LANTAVIA")
+                    evlEventLog.WriteEntry(System.Reflection.MethodBase.GetCurrentMethod().Name & vbNewLine &
+                                           My.Application.Info.DirectoryPath & vbNewLine &
+                                           " Connection was already disposed", EventLogEntryType.Error)
+                End Using
             End If
         Catch ex As Exception
             ' When no error handler is available, the error is written to the Windows Application
@@ -45,8 +46,9 @@ Public Class clsSendSMS
                 End If
                 sInfo &= String.Format(", error received is: {0}{1}", Environment.NewLine, ex)
                 If Not EventLog.SourceExists("LANTAVIA") Then EventLog.CreateEventSource("LANTAVIA", "Application")
-                Dim evlEventLog As New EventLog("Application", ".", "LANTAVIA")
-                evlEventLog.WriteEntry(sInfo, EventLogEntryType.Error)
+                Using evlEventLog As New EventLog("Application", ".", "LANTAVIA")
+                    evlEventLog.WriteEntry(sInfo, EventLogEntryType.Error)
+                End Using
             Else
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
             End If
@@ -144,10 +146,10 @@ Public Class clsSendSMS
             sbdMessage = New System.Text.StringBuilder(sMessage)
 
             For Each dcmColumn As DataColumn In dtvAllColumns.Table.Columns
-                ' Only the hour is checked. A value at 00:45 has Hour 0, so it prints as a short
-                ' date without its time.
+                ' Any nonzero time of day is printed with the date. A value at exactly midnight
+                ' prints as a short date without its time.
                 If Not IsDBNull(dtvAllColumns(0)(dcmColumn.ColumnName)) AndAlso (dcmColumn.DataType.Name = "DateTime" Or dcmColumn.DataType.Name = "Date") Then
-                    If CDate(dtvAllColumns(0)(dcmColumn.ColumnName)).Hour > 0 Then
+                    If CDate(dtvAllColumns(0)(dcmColumn.ColumnName)).TimeOfDay > TimeSpan.Zero Then
                         sbdMessage.Replace("<<" & dcmColumn.ColumnName & ">>", typConnection.mlpProcessor.FormatDate(CDate(dtvAllColumns(0)(dcmColumn.ColumnName)), "DATE_AndTime"))
                     Else
                         sbdMessage.Replace("<<" & dcmColumn.ColumnName & ">>", typConnection.mlpProcessor.FormatDate(CDate(dtvAllColumns(0)(dcmColumn.ColumnName)), "DATE_Short"))
