@@ -57,8 +57,8 @@ Public Class clsSendSMS_MessageMedia
             sServiceURL = smsSetup.TextField2
             ' HTTPS is tested before HTTP because every https value also starts with HTTP; once
             ' the prefix is stripped, the second test no longer matches.
-            If sServiceURL.ToUpper.StartsWith("HTTPS") Then sServiceURL = sServiceURL.Substring(7) 'Remove "https//"
-            If sServiceURL.ToUpper.StartsWith("HTTP") Then sServiceURL = sServiceURL.Substring(6) 'Remove "http//"
+            If sServiceURL.ToUpper.StartsWith("HTTPS") Then sServiceURL = sServiceURL.Substring(8) 'Remove "https://"
+            If sServiceURL.ToUpper.StartsWith("HTTP") Then sServiceURL = sServiceURL.Substring(7) 'Remove "http://"
 
             Dim myApi As New CommonLibrary.Encryption("CommonLibrary.Encryption")
             myApi.Decrypt(smsSetup.Password)
