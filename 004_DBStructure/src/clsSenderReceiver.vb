@@ -61,7 +61,7 @@ Public Class clsSenderReceiver
                 sSQL += " WHERE "
                 sSQL += " [ID] "
                 sSQL += " = "
-                sSQL += .ID
+                sSQL &= .ID
             End With
         Catch ex As Exception
             ' On any error while building, the caller gets a call to LogCriticalError instead
@@ -478,6 +478,8 @@ Public Class clsSenderReceiver
             ' address ID stored on the sender/receiver.
             If (typSenderReceiver.AddressID > -1) Then
                 bError = True
+            Else
+                bError = False
             End If
             ' A new delivery run makes the old drop position meaningless, because it was a
             ' position in the other run. _OrigDeliveryRunID is the run read by
@@ -539,6 +541,10 @@ Public Class clsSenderReceiver
                 End If
             End If
         Catch ex As Exception
+            bError = False
+            If bWIthinTxn = False Then
+                typConnection.dbcConnector.RollbackTransaction()
+            End If
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
         Return bError
@@ -599,9 +605,8 @@ Public Class clsSenderReceiver
             End If
             If bError = True Then
                 typSenderReceiver.ID = lNewID
-                ' The depot save result is not checked; bError keeps the value from the insert
-                ' batch.
-                clsSenderReceiverDepot.SaveSenderReceiverDepot(typSenderReceiver, typConnection)
+                ' The depot save result decides whether the later steps run.
+                bError = clsSenderReceiverDepot.SaveSenderReceiverDepot(typSenderReceiver, typConnection)
             End If
 
             If bError = True Then
@@ -639,6 +644,10 @@ Public Class clsSenderReceiver
                 End If
             End If
         Catch ex As Exception
+            bError = False
+            If bWithinTxn = False Then
+                typConnection.dbcConnector.RollbackTransaction()
+            End If
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
         Return bError
@@ -715,6 +724,7 @@ Public Class clsSenderReceiver
             Dim lEventID As Long = clsEventSetup.GetEventSetup(typEventSetup.ID, typConnection).ID
             If lEventID = 0 AndAlso typEventSetup._Deleted = False Then
                 SaveSenderReceiverNotificationEvent = clsEventSetup.InsertEventSetup(typEventSetup, typConnection, True)
+                If SaveSenderReceiverNotificationEvent = False Then Return False
                 ' Identity of the event just inserted. New field setups below are linked to
                 ' it, so it must be read before any other insert runs.
                 lEventID = typConnection.dbcConnector.Identity
@@ -833,7 +843,7 @@ Public Class clsSenderReceiver
             If eSearch = AdvancedTextBox.eSearchField.ID Then
                 sSQL &= " WHERE [SenderReceiver].[ID] = " & lID
             Else
-                If sCode = "" And sSearch1 = "" And sSearch2 = "" Then Return False
+                If sCode = "" And sDescription = "" And sSearch1 = "" And sSearch2 = "" Then Return False
                 sSQL &= " WHERE [SenderReceiver].[Active] = " & 1 & " ) As [SenderReceiver] "
                 sSQL &= " WHERE "
                 Select Case eSearch
@@ -994,14 +1004,15 @@ Public Class clsSenderReceiver
 
 #Region "DeliveryChargeAccounts "
     ''' <summary>
-    ''' Returns SQL, not a result. After an exception the function returns Nothing, which adds
-    ''' no text when appended with &amp;.
+    ''' Returns SQL, not a result. After an exception the error is reported and passed on to
+    ''' the caller.
     ''' </summary>
     Private Shared Function SaveSenderReceiverDeliveryChargeAccountDetails(ByVal typSenderReceiver As LANTAVIA.Entities.cls_SenderReceiver, typConnection As IConnectionVars) As String
         Try
             Return clsDeliveryChargeAccount.SaveDebtorDeliveryChargeAccountDetails(typSenderReceiver._typDeliveryChargeAccounts, typConnection)
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            Throw
         End Try
     End Function
 #End Region
