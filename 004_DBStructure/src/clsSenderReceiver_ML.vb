@@ -119,14 +119,19 @@ Public Class clsSenderReceiver_ML
 
 	''' <summary>
 	''' Updates the current-language row if it exists, otherwise inserts it. A failed existence
-	''' check also returns False, so that case takes the insert path.
+	''' check reports the error and writes nothing.
 	''' </summary>
 	Public Shared Function Update_SenderReceiver_ML(ByVal typSenderReceiver As LANTAVIA.Entities.cls_SenderReceiver, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars) As Boolean
 		Dim bUpdated As Boolean = False
 		Dim sSQL As String = ""
 
 		Try
-			If IsExist_SenderReceiver_ML(typSenderReceiver.ID, typConnection.chlHandler.Language.CurrentLanguageID, typConnection) = True Then
+			Dim eExist As DBConnector.clsDBConnector.eCheckValues = CheckExist_SenderReceiver_ML(typSenderReceiver.ID, typConnection.chlHandler.Language.CurrentLanguageID, typConnection)
+			If eExist = DBConnector.clsDBConnector.eCheckValues.Invalid Then
+				typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
+				Return False
+			End If
+			If eExist = DBConnector.clsDBConnector.eCheckValues.Valid Then
 				sSQL = GetSQL_Update_SenderReceiver_ML(typSenderReceiver, typConnection)
 			Else
 				sSQL = GetSQL_Insert_SenderReceiver_ML(typSenderReceiver, typConnection)
@@ -171,6 +176,12 @@ Public Class clsSenderReceiver_ML
 			typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
 		End Try
 		Return False
+	End Function
+
+
+	Private Shared Function CheckExist_SenderReceiver_ML(ByVal lSenderReceiverID As Long, ByVal iLanguageID As Integer, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars) As DBConnector.clsDBConnector.eCheckValues
+		Dim sSQL As String = GetSQL_SenderReceiver_ML(" WHERE " & "[SenderReceiverID] = " & lSenderReceiverID & " AND [LanguageID] = " & iLanguageID, typConnection)
+		Return typConnection.dbcConnector.DatasetIsEmpty(typConnection.dbcConnector.GetDataSet(sSQL))
 	End Function
 
 #End Region
