@@ -22,6 +22,10 @@ Public Class clsServerConsignmentDimensions
                         typServerConsignmentDimension.Cubic = typRow("Cubic")
                         typServerConsignmentDimension.Height = typRow("Height")
                         typServerConsignmentDimension.PrintLabelsFlag = typRow("PrintLabelsFlag")
+                        typServerConsignmentDimension.CNItemLineID = typRow("CNItemLineID")
+                        typServerConsignmentDimension.ServerQueueID = typRow("ServerQueueID")
+                        typServerConsignmentDimension.IsDeletionFlag = typRow("IsDeletionFlag")
+                        typServerConsignmentDimension.LineReference = typRow("LineReference")
 
                         Populate_ServerConsignmentDimensionList.Add(typServerConsignmentDimension)
                     Next
@@ -56,7 +60,7 @@ Public Class clsServerConsignmentDimensions
                 End If
             End If
         Catch ex As Exception
-            typConnection.dbcConnector.RollbackTransaction()
+            If Not bWithinTxn Then typConnection.dbcConnector.RollbackTransaction()
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
     End Function
@@ -243,6 +247,10 @@ Public Class clsServerConsignmentDimensions
             GetSQL_ServerConsignmentDimensions += ", [Cubic] "
             GetSQL_ServerConsignmentDimensions += ", [Height] "
             GetSQL_ServerConsignmentDimensions += ", [PrintLabelsFlag] "
+            GetSQL_ServerConsignmentDimensions += ", [CNItemLineID] "
+            GetSQL_ServerConsignmentDimensions += ", [ServerQueueID] "
+            GetSQL_ServerConsignmentDimensions += ", [IsDeletionFlag] "
+            GetSQL_ServerConsignmentDimensions += ", [LineReference] "
 
             GetSQL_ServerConsignmentDimensions += " FROM [ServerConsignmentDimensions] "
             GetSQL_ServerConsignmentDimensions += sCondition
@@ -276,6 +284,7 @@ Public Class clsServerConsignmentDimensions
     ''' <returns>cls_ServerConsignmentDimensions object</returns>
     ''' <remarks></remarks>
     Public Shared Function GetServerConsignmentDimension(ByVal sSearchClause As String, typConnection As LANTAVIA.Interfaces.IConnectionVars) As Entities.cls_ServerConsignmentDimensions
+        GetServerConsignmentDimension = New Entities.cls_ServerConsignmentDimensions
         Try
             Dim the_List As Generic.List(Of Entities.cls_ServerConsignmentDimensions)
             Dim str_SQL_ServerConsignmentDimensions As String
