@@ -51,7 +51,7 @@ Public Class clsServerConsignmentNewLine
                 End If
             End If
         Catch ex As Exception
-            typConnection.dbcConnector.RollbackTransaction()
+            If bWithinTxn = False Then typConnection.dbcConnector.RollbackTransaction()
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try
         Return bResult
@@ -227,6 +227,7 @@ Public Class clsServerConsignmentNewLine
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try
+        Return New LANTAVIA.Entities.cls_ServerConsignmentNewLine
     End Function
 
     Public Shared Function GetServerConsignmentNewLineList(ByVal sSearchClause As String, ByVal typConnection As IConnectionVars) As Generic.List(Of LANTAVIA.Entities.cls_ServerConsignmentNewLine)
