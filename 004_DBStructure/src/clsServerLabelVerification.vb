@@ -267,6 +267,7 @@ Public Class clsServerLabelVerification
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
+        Return New cls_ServerLabelVerification()
     End Function
 
     ' This Function takes in a WHERE clause and returns the cls_ServerLabelVerification entities that match that WHERE clause
