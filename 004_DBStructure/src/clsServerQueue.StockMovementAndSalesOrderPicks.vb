@@ -333,6 +333,7 @@ Partial Public Class clsServerQueue
                 strSQL.AppendLine(vbTab & "INNER JOIN SalesOrderLine On SalesOrderLine.ID = SalesOrderBatchDetail.SalesOrderLineID")
                 strSQL.AppendLine("   INNER JOIN SalesOrder On SalesOrder.ID = SalesOrderLine.SalesOrderID ")
                 strSQL.AppendLine(vbTab & "WHERE SalesOrder.BulkPickSlipID = " & llBulkPickSlipID)
+                strSQL.AppendLine(vbTab & " And SalesOrder.OperationalStatusID <> " & clsParamVar.GetID(typConnection, "SALES_ORDER_PHYSICAL_STATUS", 8, ReturnTypes.NumField1, False))
                 strSQL.AppendLine(vbTab & "GROUP BY SalesOrderBatchDetail.ProdWHBatchBinID ")
                 strSQL.AppendLine(") As Lines On Lines.ProdWHBatchBinID = WMS_ProdWHBatchBin.ID ")
                 If blnUpdated Then blnUpdated = typConnection.dbcConnector.ExecTransaction(strSQL.ToString)
