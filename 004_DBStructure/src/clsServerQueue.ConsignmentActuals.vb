@@ -11,6 +11,8 @@ Partial Public Class clsServerQueue
 	Private Shared Function ProcessUpdateConsignmentActuals(typServerQueue As cls_ServerQueue, _
 										ByVal typConnection As IConnectionVars, ByVal lstRePriceList As List(Of cls_ServerQueue)) As Boolean
 
+		Dim booInTransaction As Boolean = False
+
 		Try
 
 			Dim dstDimensions As DataSet
@@ -53,6 +55,7 @@ Partial Public Class clsServerQueue
 			Call gcmlFunction.MakeDefault(dstDimensions, "")
 
 			typConnection.dbcConnector.BeginTransaction()
+			booInTransaction = True
 
 			' The split state and the label choice are read from the first row only, and they
 			' apply to every row.
@@ -363,9 +366,9 @@ Partial Public Class clsServerQueue
 					' Because of the parentheses, the split check applies only to the weight
 					' comparison. A cubic change or a package count change triggers the respread
 					' whether or not the consignment is split.
-					If (booIsConsignmentSplit AndAlso typNewLine.Weight <> dstDimensions.Tables(0).Rows(intLoop)("Weight")) Or _
+					If booRtn AndAlso ((booIsConsignmentSplit AndAlso typNewLine.Weight <> dstDimensions.Tables(0).Rows(intLoop)("Weight")) Or _
 						typNewLine.Cubic <> dstDimensions.Tables(0).Rows(intLoop)("Cubic") Or _
-						(dblTotalPackages <> dblJobTotalPackages) Then
+						(dblTotalPackages <> dblJobTotalPackages)) Then
 
 						' Weight and cubic are spread evenly over every item line of the
 						' consignment line, rounded to 6 places. This also covers lines just
@@ -396,9 +399,9 @@ Partial Public Class clsServerQueue
 
 					' The split check here applies only to the height comparison. A length or
 					' width change updates every item line regardless.
-					If (booIsConsignmentSplit AndAlso typNewLine.Height <> dstDimensions.Tables(0).Rows(intLoop)("Height")) Or _
+					If booRtn AndAlso ((booIsConsignmentSplit AndAlso typNewLine.Height <> dstDimensions.Tables(0).Rows(intLoop)("Height")) Or _
 						(typNewLine.Length <> dstDimensions.Tables(0).Rows(intLoop)("Length")) Or _
-						(typNewLine.Width <> dstDimensions.Tables(0).Rows(intLoop)("Width")) Then
+						(typNewLine.Width <> dstDimensions.Tables(0).Rows(intLoop)("Width"))) Then
 
 						' we wil set it temprorarily to the first one and will need to be changed if it varies
 						strSQL = String.Format("UPDATE TMS_ConsignmentLine SET HeightVariesFlag = 0, WidthVariesFlag = 0, LengthVariesFlag = 0 WHERE ID = {0}", typNewLine.ID) & vbNewLine
@@ -434,6 +437,7 @@ Partial Public Class clsServerQueue
 			If booRtn Then
 
 				booRtn = typConnection.dbcConnector.CommitTransaction()
+				booInTransaction = False
 
 			End If
 
@@ -462,6 +466,7 @@ Partial Public Class clsServerQueue
 			If Not booRtn Then
 
 				typConnection.dbcConnector.RollbackTransaction()
+				booInTransaction = False
 
 				Dim objException As Exception = typConnection.dbcConnector.GetErrorException
 
@@ -495,6 +500,10 @@ Partial Public Class clsServerQueue
 			Return booRtn
 
 		Catch ex As Exception
+
+			If booInTransaction Then
+				typConnection.dbcConnector.RollbackTransaction()
+			End If
 
 			typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, _
 												ex, MsgBoxStyle.Critical)
