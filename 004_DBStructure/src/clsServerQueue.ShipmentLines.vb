@@ -48,6 +48,7 @@ Partial Public Class clsServerQueue
             End If
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+            Return False
         End Try
         Return True
     End Function
@@ -74,7 +75,7 @@ Partial Public Class clsServerQueue
                     Dim typPackageParam As cls_Param = clsParamVar.GetClass(typConnection, "PACKAGE_TYPE", row.Item("PackageTypeID"), False)
                     ' Per-package weight from the line's total. Example: Weight 12 with Qty 4
                     ' gives 3.
-                    If Val(row.Item("Qty").ToString) > 0 Then decPackageWeight = gcmlFunction.GetValue(row.Item("Weight"), 6) / row.Item("Qty")
+                    If Val(row.Item("Qty").ToString) > 0 Then decPackageWeight = gcmlFunction.GetValue(row.Item("Weight"), 6) / row.Item("Qty") Else decPackageWeight = 0
 
                     ' Volume always uses the package type's dimensions, even when the row has its
                     ' own. Example: 100 x 50 x 40 with Qty 2 gives 400000 / 1000000 = 0.4.
@@ -336,6 +337,7 @@ Partial Public Class clsServerQueue
             Return bOK
 
         Catch ex As Exception
+            typConnection.dbcConnector.RollbackTransaction()
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try
         Return False
