@@ -292,7 +292,7 @@ Partial Public Class clsServerQueue
             End If
 
             If bResult And typConnection.dbcConnector.DatasetIsEmpty(dsPackageInfo) = TrueFalseErrorType.False Then
-                ProcessPackages(dsPackageInfo, lStockOrderID, drReceipt!PrincipalID, drReceipt.Item("WarehouseID"), typServerQueue.UserID, typConnection, typServerQueue.PrinterAreaID)
+                bResult = ProcessPackages(dsPackageInfo, lStockOrderID, drReceipt!PrincipalID, drReceipt.Item("WarehouseID"), typServerQueue.UserID, typConnection, typServerQueue.PrinterAreaID)
             End If
 
             strSQL.Clear()
@@ -360,7 +360,7 @@ Partial Public Class clsServerQueue
                     Dim dsStockOrderLines As DataSet = typConnection.dbcConnector.GetDataSet(strSQL.ToString)
                     strSQL.Clear()
                     Select Case typConnection.dbcConnector.DatasetIsEmpty(dsStockOrderLines)
-                        Case TrueFalseErrorType.Error : typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException)
+                        Case TrueFalseErrorType.Error : typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException) : bResult = False
                         Case TrueFalseErrorType.True
                         Case TrueFalseErrorType.False
                             If dsStockOrderLines.Tables(0).Rows.Count > 0 Then bPerformedUpdate = True
