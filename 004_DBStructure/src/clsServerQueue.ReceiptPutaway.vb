@@ -50,6 +50,7 @@ Partial Public Class clsServerQueue
 
                 Case LANTAVIA.Enums.TrueFalseErrorType.ErrorCondition
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                    Return False
 
             End Select
 
