@@ -333,7 +333,7 @@ Partial Class clsServerQueue
                         lstRePriceList.Add(serverQueue)
                         strSQL.Clear()
                         strSQL.Append("UPDATE CustomerOrder Set NeedsReAllocationFlag = 1 WHERE ID = " & dr("ID"))
-                        blnOK = typConnection.dbcConnector.ExecSQL(strSQL.ToString)
+                        typConnection.dbcConnector.ExecSQL(strSQL.ToString)
                         ProcessReAllocateReservations(New cls_ServerQueue, typConnection, lstRePriceList, typRePriceConsignment)
                     Next
                 Case TrueFalseErrorType.Error
