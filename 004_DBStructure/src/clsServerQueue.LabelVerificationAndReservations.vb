@@ -125,7 +125,6 @@ Partial Public Class clsServerQueue
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, New Exception(String.Format("Customer Order Bulk Pick has not completed processing for BulkPickSlipID - {0}", lngBulkSlipID)), MsgBoxStyle.Critical)
                 Return False
             End If
-            bolSuccessfulThroughout = typConnection.dbcConnector.BeginTransaction
             ' A slip with StatusID 3 is reported as a success without any verification being
             ' written.
             If clsCustomerOrderBulkSlip.GetCustomerOrderBulkSlip(lngBulkSlipID, typConnection).StatusID = 3 Then
@@ -133,6 +132,7 @@ Partial Public Class clsServerQueue
                 'Incorrect labels cannot be recovered nor can it be verified.
                 Return True
             End If
+            bolSuccessfulThroughout = typConnection.dbcConnector.BeginTransaction
             If bolSuccessfulThroughout = False Then
                 Return False
             End If
@@ -238,15 +238,17 @@ Partial Public Class clsServerQueue
                 strSQL.AppendLine(" INNER JOIN CustomerOrder ON CustomerOrderLine.CustomerOrderID = CustomerOrder.ID ")
                 strSQL.AppendLine(" WHERE CustomerOrder.BulkPickSlipID = " & lngBulkSlipID & " ")
                 strSQL.AppendLine(" AND TMS_CNItemLine.LabelVerified = " & CInt(YesNoType.Yes) & " ")
-                bolSuccessfulThroughout = typConnection.dbcConnector.ExecSQL(strSQL.ToString)
+                If typConnection.dbcConnector.ExecSQL(strSQL.ToString) = False Then
+                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, vb.MsgBoxStyle.Critical)
+                End If
                 Dim typBulkSlip As cls_CustomerOrderBulkSlip = clsCustomerOrderBulkSlip.GetCustomerOrderBulkSlip(lngBulkSlipID, typConnection)
                 typConnection.chlHandler.UserID = typServerQueue.UserID
                 clsAuditLog.AuditLog(ENumAuditLog_SourceName.Customer_Order_Bulk_Slip, EnumAuditLog_Action.Verified, CStr(lngBulkSlipID), "Slip No: " + typBulkSlip.SlipNumber, typConnection, False)
             End If
 
             If bolSuccessfulThroughout = True Then
-                ' The ServerLabelVerification row is deleted only when every step succeeded. On
-                ' failure it stays in place.
+                ' The ServerLabelVerification row is deleted only when the despatch batch was
+                ' committed. On failure it stays in place.
                 typConnection.dbcConnector.ExecSQL("DELETE FROM ServerLabelVerification WHERE ID = " & typServerQueue.ReferenceID)
             End If
             If bolSuccessfulThroughout = False Then
@@ -255,6 +257,7 @@ Partial Public Class clsServerQueue
             End If
             Return bolSuccessfulThroughout
         Catch ex As Exception
+            typConnection.dbcConnector.RollbackTransaction()
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, vb.MsgBoxStyle.Critical)
             Return False
         End Try
