@@ -371,6 +371,7 @@ Partial Public Class clsServerQueue
                     }
 
                     blnResult = clsPackageNumber.InsertWMS_PackageNumber(typPackageNumber, typConnection)
+                    If Not blnResult Then Return False
 
                 End If
 
