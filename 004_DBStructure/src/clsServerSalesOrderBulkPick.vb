@@ -120,7 +120,7 @@ Public Class clsServerSalesOrderBulkPick
             ByVal typConnection As IConnectionVars
         ) As Boolean
         Dim blnResults As Boolean
-        If GetServerSalesOrderBulkPick(typServerSalesOrderBulkPick.ID, typConnection).ID = 0 Then
+        If GetServerSalesOrderBulkPick(" WHERE [ServerSalesOrderBulkPick].[ID] = " & typServerSalesOrderBulkPick.ID, typConnection).ID = 0 Then
             blnResults = InsertServerSalesOrderBulkPick(typServerSalesOrderBulkPick, typConnection)
         Else
             blnResults = UpdateServerSalesOrderBulkPick(typServerSalesOrderBulkPick, typConnection)
@@ -269,6 +269,7 @@ Public Class clsServerSalesOrderBulkPick
         Catch excError As Exception
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, excError, MsgBoxStyle.Critical)
         End Try
+        Return (New cls_ServerSalesOrderBulkPick)
     End Function
     ''' <summary>
     ''' Returns an empty list after an exception, the same as when nothing matches.
