@@ -146,6 +146,10 @@ Public Class clsServerSalesOrderBulkPickBatches
         Dim typTempServerSalesOrderBulkPickBatches As cls_ServerSalesOrderBulkPickBatches
         Dim blnAns As Boolean
         typTempServerSalesOrderBulkPickBatches = GetServerSalesOrderBulkPickBatches(typServerSalesOrderBulkPickBatches.ID, typConnection)
+        ' When the stored line could not be read, nothing is written.
+        If typTempServerSalesOrderBulkPickBatches Is Nothing Then
+            Return False
+        End If
         ' An ID of 0 on the re-read line is taken to mean no row has that ID, so the line is
         ' inserted; any other ID updates the stored row in place.
         If typTempServerSalesOrderBulkPickBatches.ID = 0 Then
@@ -331,7 +335,12 @@ Public Class clsServerSalesOrderBulkPickBatches
         Try
             SQLString = GetSQL_ServerSalesOrderBulkPickBatches(typConnection, sSearchClause)
 
-            lstServerSalesOrderBulkPickBatchesList = Populate_ServerSalesOrderBulkPickBatchesList(typConnection.dbcConnector.GetDataSet(SQLString), typConnection)
+            Dim dtsDataset As System.Data.DataSet = typConnection.dbcConnector.GetDataSet(SQLString)
+            lstServerSalesOrderBulkPickBatchesList = Populate_ServerSalesOrderBulkPickBatchesList(dtsDataset, typConnection)
+            ' A failed read gives Nothing, as an exception does, rather than an empty entity.
+            If typConnection.dbcConnector.DatasetIsEmpty(dtsDataset) = TrueFalseErrorType.ErrorOccurred Then
+                Return Nothing
+            End If
             'Return the first object
             If lstServerSalesOrderBulkPickBatchesList.Count > 0 Then
                 ' When several rows match, only the first is used.
@@ -345,7 +354,7 @@ Public Class clsServerSalesOrderBulkPickBatches
         End Try
 
         ' This is reached only after an exception, so callers then get Nothing instead of an empty
-        ' entity.
+        ' entity, as they do after a failed read.
         Return Nothing
     End Function
 
