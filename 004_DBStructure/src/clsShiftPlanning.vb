@@ -67,10 +67,10 @@ Public Class clsShiftPlanning
             ' When loading fails the Try is left and the method returns False without touching the
             ' counter.
             If LoadShiftPlan(typConnection) = False Then Exit Try
-            ' An empty plan returns before the counter is set, so NumberChanges keeps any value
-            ' from an earlier call.
+            ' An empty plan resets the counter to zero and returns.
             If _gltypShiftPlan.Count = 0 Then
                 'Nothing to do
+                _lNumTimeChanges = 0
                 Return True
             End If
             ' Every loaded row matches one work centre, shift and day, so the first row's shift
