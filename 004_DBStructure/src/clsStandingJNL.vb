@@ -73,7 +73,7 @@ Public Class clsStandingJNL
             Dim sDefaultCurrency As String = clsParamVar.GetValue(typConnection, "CURRENCY_TYPE", ReturnTypes.ID, lCompanyOperCurrencyID, ReturnTypes.Code, False, False)
 
             sSQLStr = " SELECT " & vbNewLine
-            sSQLStr &= " JD.* " & vbNewLine
+            sSQLStr &= " JD.[ID], JD.[JournalHeaderID], JD.[JournalLineNo], JD.[GL_LocationID], JD.[GL_AccountID], JD.[Amount], JD.[Description] " & vbNewLine
             sSQLStr &= " ,GL_LOC.Code AS [GL_Location]" & vbNewLine
             sSQLStr &= " ,GL_ACC.GL_AccountNo AS [GL_AcctNo] " & vbNewLine
             sSQLStr &= " ," & clsCommonFunctions.GetSQL_MLField(typConnection, "AccountName", "ACC", "ACC_ML", "GL_AcctName") & vbNewLine
