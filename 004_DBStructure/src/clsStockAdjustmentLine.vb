@@ -158,7 +158,7 @@ Public Class clsStockAdjustmentLine
                 GetSQL_Insert_WMS_StockAdjustmentLine &= " ( "
                 ' The values must stay in the same order as the column list above.
                 GetSQL_Insert_WMS_StockAdjustmentLine &= "  " & .StockAdjustmentID
-                GetSQL_Insert_WMS_StockAdjustmentLine &= ", " & .ProductCost
+                GetSQL_Insert_WMS_StockAdjustmentLine &= ", " & .ProductCost.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 GetSQL_Insert_WMS_StockAdjustmentLine &= ", " & .StockTransactionID
                 GetSQL_Insert_WMS_StockAdjustmentLine &= " ) "
             End With
@@ -180,7 +180,7 @@ Public Class clsStockAdjustmentLine
                 GetSQL_Update_WMS_StockAdjustmentLine = " UPDATE [WMS_StockAdjustmentLine] "
                 GetSQL_Update_WMS_StockAdjustmentLine &= " SET "
                 GetSQL_Update_WMS_StockAdjustmentLine &= " [StockAdjustmentID] = " & .StockAdjustmentID
-                GetSQL_Update_WMS_StockAdjustmentLine &= ", [ProductCost] = " & .ProductCost
+                GetSQL_Update_WMS_StockAdjustmentLine &= ", [ProductCost] = " & .ProductCost.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 GetSQL_Update_WMS_StockAdjustmentLine &= ", [StockTransactionID] = " & .StockTransactionID
                 GetSQL_Update_WMS_StockAdjustmentLine &= " WHERE "
                 GetSQL_Update_WMS_StockAdjustmentLine &= " [ID] "
