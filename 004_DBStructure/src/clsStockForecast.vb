@@ -242,7 +242,7 @@ Public Class clsStockForecast
 
                 eSummariseBy = LANTAVIA.Enums.YesNoType.No
 
-                If sSummariseBy.Contains("run") Then
+                If sSummariseBy IsNot Nothing AndAlso sSummariseBy.Contains("run") Then
                     eSummariseBy = LANTAVIA.Enums.YesNoType.Yes
                 End If
 
@@ -660,7 +660,7 @@ Public Class clsStockForecast
             sSQL = "UPDATE WMS_ProdWH SET "
             If bLowStock Then
                 sSQL &= " EstimatedLowStockDate = " & typConnection.dbcConnector.Date2SQL(dteDate)
-                sSQL &= ", EstimatedLowStockQty = " & decQuantity
+                sSQL &= ", EstimatedLowStockQty = " & decQuantity.ToString(System.Globalization.CultureInfo.InvariantCulture)
             Else
                 sSQL &= " EstimatedLowStockDate = NULL "
                 sSQL &= " , EstimatedLowStockQty = 0 "
@@ -875,7 +875,7 @@ Line39:
 
                     ' When the work dates run out, the forecast date is moved past dteUpToDate, so
                     ' no more daily rows are made for this product.
-                    If iWorkDateCount < _lstWorkDatesForSALESAvg.Count - 1 Then
+                    If iWorkDateCount < _lstWorkDatesForSALESAvg.Count Then
                         dteForecastDate = _lstWorkDatesForSALESAvg(iWorkDateCount)
                     Else
                         dteForecastDate = dteUpToDate.AddDays(1)
