@@ -103,6 +103,7 @@ Public Class clsStockMovementPackage
                 End If
             Next I
         Catch Ex As Exception
+            bSave = False
             typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, Ex, MsgBoxStyle.Critical)
         End Try
 
