@@ -586,6 +586,9 @@ Public Class clsStockMovementPrint : Implements IDisposable
                 sbString.Append(GetReportXML("DocumentFooter-Transfer", iSectionHeight, typConnection, iSectionFooter))
             End If
 
+            If _bLineContinued Then
+                sContinued = HtmlEncode(_sContinued)
+            End If
             sbString.Append(sContinued)
 
 			sbString.Replace("%PrintDate%", HtmlEncode(Format(Date.Today(), "dd/MM/yyyy")))
@@ -724,7 +727,7 @@ Public Class clsStockMovementPrint : Implements IDisposable
                     iAvailable -= iSectionLine
                 End If
 
-                _bLineContinued = False
+                If Not _bMoreToCome Then _bLineContinued = False
                 ' Leaving here keeps _iLineCounter on this row, so the next page repeats the
                 ' product line and continues its batch lines from _iBatchLineCounter.
                 If _bMoreToCome Then Exit For
