@@ -685,7 +685,7 @@ Partial Public Class clsStockOrder
                 If typStockOrder.PrincipalAddressID > -1 Then bSave = True
                 If bSave Then
                     typStockOrder.ReceiverAddressID = clsAddress.SaveAddress(typStockOrder.ReceiverAddress, typConnection)
-                    If typStockOrder.ReceiverAddressID > -1 Then bSave = True
+                    bSave = (typStockOrder.ReceiverAddressID > -1)
                 End If
             End If
 
