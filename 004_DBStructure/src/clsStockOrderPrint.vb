@@ -699,11 +699,6 @@ Public Class clsStockOrderPrint
                         End While
                     End If
                 End If
-                ' The batch counter goes back to 0 only when the product line finished on this
-                ' page. Otherwise the next page resumes at the row that did not fit.
-                If Not _bMoreToCome Then
-                    _iBatchLineCounter = 0
-                End If
                 ' Plan lines only follow a product line when the status is code 1. They start at
                 ' the running iY, and their height is added back here because GetPrePlanLines
                 ' takes the position by value.
@@ -713,7 +708,11 @@ Public Class clsStockOrderPrint
                     iSectionHeight += iAddHeight
                     iY += iAddHeight
                     iAvailable -= iAddHeight
-                    If _bMoreToCome Then Exit While
+                End If
+                ' The batch counter goes back to 0 only when the product line finished on this
+                ' page. Otherwise the next page resumes at the row that did not fit.
+                If Not _bMoreToCome Then
+                    _iBatchLineCounter = 0
                 End If
                 If _bMoreToCome Then Exit While
                 _iLineCounter += 1
