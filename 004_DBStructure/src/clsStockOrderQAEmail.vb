@@ -12,7 +12,7 @@ Public Class clsStockOrderQAEmail
     ''' <returns>True if successfull, otherwise False</returns>
     ''' <remarks></remarks>
     Public Shared Function StockOrderQAEmail(ByVal typStockOrder As LANTAVIA.Entities.cls_StockOrder, ByVal typConnection As IConnectionVars, Optional ByVal bWithinTxn As Boolean = False, Optional ByVal bFromServer As Boolean = False) As Boolean
-        Return StockOrderQAEmail(typStockOrder.ID, typStockOrder.Customer.ID, typConnection, bWithinTxn, bFromServer)
+        Return StockOrderQAEmail(typStockOrder.ID, typStockOrder.Customer.ID, typConnection, bWithinTxn, bFromServer:=bFromServer)
     End Function
 
     ''' <summary>
@@ -56,7 +56,9 @@ Public Class clsStockOrderQAEmail
             ' The Using block disposes the email log object even when sending throws.
             Using clsEmailLogStockOrder As New clsEmailLog.StockOrderQA(typConnection)
                 'Send message to let user know it was automatically sent
-                If clsEmailLogStockOrder.EmailStockOrderQA(lStockOrderID, typStockOrder.OrderNo, bWithinTxn) = True AndAlso bDoNotShowMessage = False Then
+                Dim bSent As Boolean = clsEmailLogStockOrder.EmailStockOrderQA(lStockOrderID, typStockOrder.OrderNo, bWithinTxn)
+                If bSent = False Then Return bEmailStockOrderQA
+                If bDoNotShowMessage = False Then
                     ' With exactly one recipient the message names that address; with several, a
                     ' general message is shown instead.
                     If lstEmail.Count = 1 Then
