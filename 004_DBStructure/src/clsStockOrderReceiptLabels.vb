@@ -290,8 +290,8 @@ Public Class clsStockOrderReceiptLabels
                 typLabelDetails.Reference = row("Reference").ToString
                 typLabelDetails.CustomerReference = row("CustomerReference").ToString
                 typLabelDetails.ReceiptDate = dteReceiptDate
-                typLabelDetails.ProductCode = row("ProductCode")
-                typLabelDetails.ProductDesc = row("ProductDesc")
+                typLabelDetails.ProductCode = row("ProductCode").ToString
+                typLabelDetails.ProductDesc = row("ProductDesc").ToString
                 ' Val of a NULL value gives 0 labels.
                 typLabelDetails.NoLabels = Val(row("NoLabels").ToString)
                 typLabelDetails.PrincipalCode = row("PrincipalCode").ToString
@@ -501,6 +501,10 @@ Public Class clsStockOrderReceiptLabels
                 PrintPreview.SuppressErrors = True
             End If
             objPreview.PrintPreview(arrstrXML, typConnection.chlHandler.ApplicationObject, hstImages, Nothing)
+            If PrintPreview.SuppressErrors AndAlso PrintPreview.ErrorException IsNot Nothing Then
+                typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, PrintPreview.ErrorException, MsgBoxStyle.Critical)
+                PrintPreview.ErrorException = Nothing
+            End If
 
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
