@@ -139,8 +139,8 @@ Public Class clsStockRegradeLine
                 sSQL += ", " & typConnection.dbcConnector.Date2SQL(.UseByDate)
                 sSQL += ", " & .OldGradeID
                 sSQL += ", " & .NewGradeID
-                sSQL += ", " & .SOHQty
-                sSQL += ", " & .SOHRegradeQty
+                sSQL += ", " & .SOHQty.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL += ", " & .SOHRegradeQty.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL += ", " & .BinLocationID
                 sSQL += ", " & typConnection.dbcConnector.Str2SQL(.Notes)
                 sSQL += ", " & .PackageID
@@ -191,8 +191,8 @@ Public Class clsStockRegradeLine
                 sSQL += ", [UseByDate] = " & typConnection.dbcConnector.Date2SQL(.UseByDate)
                 sSQL += ", [OldGradeID] = " & .OldGradeID
                 sSQL += ", [NewGradeID] = " & .NewGradeID
-                sSQL += ", [SOHQty] = " & .SOHQty
-                sSQL += ", [SOHRegradeQty] = " & .SOHRegradeQty
+                sSQL += ", [SOHQty] = " & .SOHQty.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL += ", [SOHRegradeQty] = " & .SOHRegradeQty.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL += ", [BinLocationID] = " & .BinLocationID
                 sSQL += ", [Notes] = " & typConnection.dbcConnector.Str2SQL(.Notes)
                 sSQL += ", [PackageID] = " & .PackageID
