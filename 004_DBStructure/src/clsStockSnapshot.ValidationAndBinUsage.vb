@@ -117,8 +117,8 @@ Partial Public Class clsStockSnapshot
 
             Dim strSQL As String = ""
 
-            ' Fetches 11 rows, but the loop below lists at most 10 and appends "..." when it
-            ' reaches the tenth.
+            ' Fetches 11 rows; the loop below lists at most 10 and appends "..." when an
+            ' eleventh came back.
             strSQL = "SELECT TOP 11 Product.ID, Product.Code, Product.LongDescription " + vbNewLine
             strSQL &= " FROM WMS_StockSnapshotDetail " + vbNewLine
             strSQL &= " INNER JOIN Product ON Product.ID = WMS_StockSnapshotDetail.ProductID " + vbNewLine
@@ -136,7 +136,7 @@ Partial Public Class clsStockSnapshot
                     For Each drwCurrent As DataRow In dstProducts.Tables(0).Rows
                         iRecs += 1
                         strProducts &= "    " & drwCurrent("Code").ToString & " - " & drwCurrent("LongDescription") & vbNewLine
-                        If iRecs >= 10 Then
+                        If iRecs >= 10 AndAlso dstProducts.Tables(0).Rows.Count > 10 Then
                             strProducts &= "..." & vbNewLine
                             Exit For
                         End If
@@ -236,14 +236,13 @@ Partial Public Class clsStockSnapshot
             If dteChargeDate.Year > 1 Then
                 strSQL += " AND WMS_StockSnapshotDetail.ChargeDate = " & typConnection.dbcConnector.Date2SQL(dteChargeDate)
             End If
-            ' The update runs only when every product had a pallet conversion. A single missing
-            ' conversion leaves all lines of this principal without recalculated pallets and makes
-            ' the method return False.
-            If bResult = True Then
-                bResult = typConnection.dbcConnector.ExecTransaction(strSQL)
-            End If
+            ' The update runs even when some products lack a pallet conversion. Their lines are
+            ' not recalculated, and the method still returns False.
+            Dim bUpdated As Boolean = typConnection.dbcConnector.ExecTransaction(strSQL)
+            bResult = bResult AndAlso bUpdated
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+            bResult = False
         End Try
         Return bResult
     End Function
