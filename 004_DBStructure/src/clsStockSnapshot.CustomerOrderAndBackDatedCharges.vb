@@ -100,12 +100,12 @@ Partial Public Class clsStockSnapshot
                 ' Each product total is rounded to a whole number before summing, and TotalCubic
                 ' uses that same rounded quantity times the volume.
                 If bRoundUpStorageQty = True Then
-                    strSQL.AppendLine("	, SUM(CASE WHEN ROUND(SOHQty, 2) < ROUND(SOHQty, 0) THEN ")
+                    strSQL.AppendLine("	, SUM(CASE WHEN ROUND(SOHQty, 2) > ROUND(SOHQty, 0) THEN ")
                     strSQL.AppendLine("       ROUND(SOHQty + 1, 0) ")
                     strSQL.AppendLine("    ELSE ")
                     strSQL.AppendLine("       ROUND(SOHQty, 0) ")
                     strSQL.AppendLine("    END) AS SOHQuantity ")
-                    strSQL.AppendLine("	, SUM(CASE WHEN ROUND(SOHQty, 2) < ROUND(SOHQty, 0) THEN ")
+                    strSQL.AppendLine("	, SUM(CASE WHEN ROUND(SOHQty, 2) > ROUND(SOHQty, 0) THEN ")
                     strSQL.AppendLine("       ROUND(SOHQty + 1, 0) ")
                     strSQL.AppendLine("    ELSE ")
                     strSQL.AppendLine("       ROUND(SOHQty, 0) ")
@@ -186,10 +186,14 @@ Partial Public Class clsStockSnapshot
                 strSQL.AppendLine(" AND ReceiverLines.PrincipalID = WMS_StockSnapshotSummary.PrincipalID ")
                 strSQL.AppendLine(" AND ReceiverLines.UOMID = WMS_StockSnapshotSummary.UOMID ")
                 strSQL.AppendLine(" WHERE WMS_StockSnapshotSummary.ReceiverID = 0")
+                strSQL.AppendLine(" AND WMS_StockSnapshotSummary.StockSnapshotID = " & lStockSnapshotID)
+                If dteChargeDate.Year > 1 Then
+                    strSQL.AppendLine(" AND WMS_StockSnapshotSummary.ChargeDate = " & typConnection.dbcConnector.Date2SQL(dteChargeDate))
+                End If
                 strSQL.AppendLine()
                 ' This runs in the same batch as the UPDATE and removes rows where both quantity
                 ' and cubic are now zero.
-                strSQL.AppendLine(" DELETE FROM WMS_Stocksnapshotsummary WHERE PrincipalID = " & typPrincipal.ID & " AND SOHQuantity = 0 AND TotalCubic = 0 ")
+                strSQL.AppendLine(" DELETE FROM WMS_Stocksnapshotsummary WHERE PrincipalID = " & typPrincipal.ID & " AND StockSnapshotID = " & lStockSnapshotID & " AND SOHQuantity = 0 AND TotalCubic = 0 ")
 
                 PopulateCustomerOrderCharges = typConnection.dbcConnector.ExecSQL(strSQL.ToString)
             End If
@@ -349,7 +353,7 @@ Partial Public Class clsStockSnapshot
                     sSQL += " VALUES(" & lStockSnapshotID
                     sSQL += ", " & typPrincipal.ID
                     sSQL += ", " & i
-                    sSQL += ", " & dctExtraCharges(i)(dteKey)
+                    sSQL += ", " & dctExtraCharges(i)(dteKey).ToString(System.Globalization.CultureInfo.InvariantCulture)
                     sSQL += ", " & typConnection.dbcConnector.Date2SQL(dteKey) & ")"
 
                     ProcessBackDatedTransactions = typConnection.dbcConnector.ExecTransaction(sSQL)
@@ -380,6 +384,7 @@ Partial Public Class clsStockSnapshot
 
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            ProcessBackDatedTransactions = False
         End Try
 
         Return ProcessBackDatedTransactions
