@@ -214,6 +214,7 @@ Partial Public Class clsStockSnapshot
 
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            bResult = False
         End Try
 
         Return bResult
