@@ -27,7 +27,7 @@ Partial Public Class clsStockValuation
 			typStockValuation.UpdatedByID = typConnection.chlHandler.UserID
 
 			'Begin Transaction
-			If Not typConnection.dbcConnector.BeginTransaction() Then Return False
+			If Not typConnection.dbcConnector.BeginTransaction() Then Return -1
 
 			' The header must be inserted first. The ID it produces is embedded in every detail
 			' row and in every filter of the populate SQL.
@@ -46,7 +46,7 @@ Partial Public Class clsStockValuation
 				Else
 					sSQL = GetSQL_PopulateValuations(typStockValuation, bUseCostPlusPricing, typConnection)
 				End If
-				bSuccess = typConnection.dbcConnector.ExecTransaction(sSQL)
+				bSuccess = sSQL <> "" AndAlso typConnection.dbcConnector.ExecTransaction(sSQL)
 			End If
 
 			If bSuccess Then
@@ -105,7 +105,7 @@ Partial Public Class clsStockValuation
 				Else
 					sSQL = GetSQL_PopulateValuations(typStockValuation, bUseCostPlusPricing, typConnection)
 				End If
-				bSuccess = typConnection.dbcConnector.ExecTransaction(sSQL)
+				bSuccess = sSQL <> "" AndAlso typConnection.dbcConnector.ExecTransaction(sSQL)
 			End If
 
 			If bSuccess Then
@@ -121,14 +121,14 @@ Partial Public Class clsStockValuation
 			If bSuccess Then
 				Return typStockValuation.ID <> 0
 			Else
-				Return True
+				Return False
 			End If
 
 		Catch ex As System.Exception
 			typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
 		End Try
 
-		Return True
+		Return False
 
 	End Function
 
@@ -276,6 +276,7 @@ Partial Public Class clsStockValuation
 
 		Catch ex As System.Exception
 			typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+			sSQL = ""
 		End Try
 
 		Return sSQL
