@@ -68,7 +68,7 @@ Public Class clsStockWarningCache
             '---> Determine if there are dates in the past (older than actual date) that need to be split into its own end of day line
             dtvViewStockForecast.Sort = "ProductID, LineType, ETADate "
             For Each drvFCT As DataRowView In dtvViewStockForecast
-                If typProductFWC.ProductID <> drvFCT("ProductID") Then
+                If typProductFWC.ProductID = drvFCT("ProductID") Then
 
                     Dim dtNewEndOfDay As DateTime
                     Dim typDocType As eForecastDocumentType = CType(drvFCT("DocumentType"), eForecastDocumentType)
