@@ -387,6 +387,8 @@ Public Class clsStocktakeDepartment
 
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
 
+            Return New cls_StocktakeDepartment
+
         End Try
 
     End Function
