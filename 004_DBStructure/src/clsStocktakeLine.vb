@@ -46,11 +46,13 @@ Public Class clsStocktakeLine
                         typStocktakeLine.LineNotes = .Item("LineNotes").ToString
                         ' IsManualReason and ReasonDesc only come from queries that join the
                         ' reason data. The select built in this class has neither, so ManualReason
-                        ' is left at its default there.
+                        ' is read from its stored column there.
                         If dtvView.Table.Columns.Contains("IsManualReason") Then
                             If .Item("IsManualReason") = YesNoType.Yes Then
                                 typStocktakeLine.ManualReason = .Item("ReasonDesc").ToString
                             End If
+                        ElseIf dtvView.Table.Columns.Contains("ManualReason") Then
+                            typStocktakeLine.ManualReason = .Item("ManualReason").ToString
                         End If
                         typStocktakeLine.StockNotesID = .Item("StockNotesID")
                         ' StockNotesText is likewise optional and only read when the view carries
@@ -161,15 +163,15 @@ Public Class clsStocktakeLine
                 sSQL += ", " & .GradeID
                 sSQL += ", " & typConnection.dbcConnector.Date2SQL(.UseByDate)
                 sSQL += ", " & typConnection.dbcConnector.Date2SQL(.MfgDate)
-                sSQL += ", " & .SOHQty
-                sSQL += ", " & .CountQty
+                sSQL += ", " & .SOHQty.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL += ", " & .CountQty.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL += ", " & .PageNo
                 sSQL += ", " & .LineNo
                 sSQL += ", " & .JobID
                 sSQL += ", " & .BatchCardID
                 sSQL += ", " & .PackageID
                 sSQL += ", " & .PreCounted
-                sSQL += ", " & .WIPQty
+                sSQL += ", " & .WIPQty.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL += ", " & .ReasonID
                 sSQL += ", " & typConnection.dbcConnector.Str2SQL(.LineNotes)
                 sSQL += ", " & typConnection.dbcConnector.Str2SQL(.ManualReason)
@@ -207,15 +209,15 @@ Public Class clsStocktakeLine
                 sSQL += ", [GradeID] = " & .GradeID
                 sSQL += ", [UseByDate] = " & typConnection.dbcConnector.Date2SQL(.UseByDate)
                 sSQL += ", [MfgDate] = " & typConnection.dbcConnector.Date2SQL(.MfgDate)
-                sSQL += ", [SOHQty] = " & .SOHQty
-                sSQL += ", [CountQty] = " & .CountQty
+                sSQL += ", [SOHQty] = " & .SOHQty.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL += ", [CountQty] = " & .CountQty.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL += ", [PageNo] = " & .PageNo
                 sSQL += ", [LineNo] = " & .LineNo
                 sSQL += ", [JobID] = " & .JobID
                 sSQL += ", [BatchCardID] = " & .BatchCardID
                 sSQL += ", [PackageID] = " & .PackageID
                 sSQL += ", [PreCounted] = " & .PreCounted
-                sSQL += ", [WIPQty] = " & .WIPQty
+                sSQL += ", [WIPQty] = " & .WIPQty.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL += ", [ReasonID] = " & .ReasonID
                 sSQL += ", [LineNotes] = " & typConnection.dbcConnector.Str2SQL(.LineNotes)
                 sSQL += ", [ManualReason] = " & typConnection.dbcConnector.Str2SQL(.ManualReason)
