@@ -236,6 +236,7 @@ Public Class clsStocktakeLineCount
                         typCountLine.StocktakeLineID = typCountLine.StocktakeLine.ID
                         Return True
                     End If
+                    Return False
                 Case 0
                     ' Only the first matching row is used if more than one line shares the same
                     ' key.
@@ -329,14 +330,14 @@ Public Class clsStocktakeLineCount
             sSQL &= " ( "
             sSQL &= "  " & CStr(.StocktakeID)
             sSQL &= ", " & CStr(.StocktakeLineID)
-            sSQL &= ", " & CStr(.CountQty)
+            sSQL &= ", " & .CountQty.ToString(System.Globalization.CultureInfo.InvariantCulture)
             sSQL &= ", " & CStr(.EnteredByID)
             ' Both timestamps come from the database server clock, not the client.
             sSQL &= ", GetDate() "
             sSQL &= ", " & CStr(.LastUserID)
             sSQL &= ", GetDate() "
             sSQL &= ", " & CStr(.UOMID)
-            sSQL &= ", " & CStr(.EnteredQty)
+            sSQL &= ", " & .EnteredQty.ToString(System.Globalization.CultureInfo.InvariantCulture)
             sSQL &= ", " & CStr(.LocationID)
             sSQL &= ", " & typConnection.dbcConnector.Str2SQL(.Reference)
             sSQL &= " ) "
@@ -358,7 +359,7 @@ Public Class clsStocktakeLineCount
             sSQL &= " SET "
             sSQL &= "  [StocktakeID] = " & CStr(.StocktakeID)
             sSQL &= ", [StocktakeLineID] = " & CStr(.StocktakeLineID)
-            sSQL &= ", [CountQty] = " & CStr(.CountQty)
+            sSQL &= ", [CountQty] = " & .CountQty.ToString(System.Globalization.CultureInfo.InvariantCulture)
             sSQL &= ", [EnteredByID] = " & CStr(.EnteredByID)
             ' EnteredDate is written back from the object, while LastUpdated always takes the
             ' server time.
@@ -366,7 +367,7 @@ Public Class clsStocktakeLineCount
             sSQL &= ", [LastUserID] = " & CStr(.LastUserID)
             sSQL &= ", [LastUpdated] = getdate() "
             sSQL &= ", [UOMID] = " & CStr(.UOMID)
-            sSQL &= ", [EnteredQty] = " & CStr(.EnteredQty)
+            sSQL &= ", [EnteredQty] = " & .EnteredQty.ToString(System.Globalization.CultureInfo.InvariantCulture)
             sSQL &= ", [LocationID] = " & CStr(.LocationID)
             sSQL &= ", [Reference] = " & typConnection.dbcConnector.Str2SQL(.Reference)
             sSQL &= " WHERE "
@@ -445,7 +446,7 @@ Public Class clsStocktakeLineCount
                     bResult = typConnection.dbcConnector.ExecTransaction(sSQL)
                     ' The new ID comes from Identity straight after the insert, before the next
                     ' statement in the loop replaces it.
-                    If .CountLines(iCount).ID = 0 Then .CountLines(iCount).ID = typConnection.dbcConnector.Identity
+                    If bResult AndAlso .CountLines(iCount).ID = 0 Then .CountLines(iCount).ID = typConnection.dbcConnector.Identity
                     If Not bResult Then
                         Return False
                     End If
