@@ -450,7 +450,7 @@ Public Class clsSubcontractorCommodity
                 lPreferredSubcontractorID = 0
             End If
             'If only one subcontractor is suitable, then this is preferred subcontractor
-            If lstSubcontractors.Count = 1 Then
+            If lstSubcontractors.Distinct().Count() = 1 Then
                 lPreferredSubcontractorID = lstSubcontractors(0)
             End If
         Catch ex As Exception
