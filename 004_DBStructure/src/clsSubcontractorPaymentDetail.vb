@@ -166,8 +166,8 @@ Public Class clsSubcontractorPaymentDetail
 					sSQL &= "  " & CStr(.SubcontractorPaymentHeaderID)
 				End If
 				sSQL &= ", " & typConnection.dbcConnector.Date2SQL(.WorkingDate)
-				sSQL &= ", " & CStr(.WorkingHours)
-				sSQL &= ", " & CStr(.HourlyRate)
+				sSQL &= ", " & .WorkingHours.ToString(System.Globalization.CultureInfo.InvariantCulture)
+				sSQL &= ", " & .HourlyRate.ToString(System.Globalization.CultureInfo.InvariantCulture)
 				sSQL &= ", " & CStr(.TypeID)
 				sSQL &= ", " & CStr(.Override)
 				sSQL &= ", " & typConnection.dbcConnector.Str2SQL(.LineNotes)
@@ -202,8 +202,8 @@ Public Class clsSubcontractorPaymentDetail
 				sSQL &= " SET "
 				sSQL &= "  [SubcontractorPaymentHeaderID] = " & CStr(.SubcontractorPaymentHeaderID)
 				sSQL &= ", [WorkingDate] = " & typConnection.dbcConnector.Date2SQL(.WorkingDate)
-				sSQL &= ", [WorkingHours] = " & CStr(.WorkingHours)
-				sSQL &= ", [HourlyRate] = " & CStr(.HourlyRate)
+				sSQL &= ", [WorkingHours] = " & .WorkingHours.ToString(System.Globalization.CultureInfo.InvariantCulture)
+				sSQL &= ", [HourlyRate] = " & .HourlyRate.ToString(System.Globalization.CultureInfo.InvariantCulture)
 				sSQL &= ", [TypeID] = " & CStr(.TypeID)
 				sSQL &= ", [Override] = " & CStr(.Override)
 				sSQL &= ", [LineNotes] = " & typConnection.dbcConnector.Str2SQL(.LineNotes)
@@ -239,8 +239,8 @@ Public Class clsSubcontractorPaymentDetail
 				sSQL &= " SET "
 				sSQL &= "  [SubcontractorPaymentHeaderID] = " & CStr(.SubcontractorPaymentHeaderID)
 				sSQL &= ", [WorkingDate] = " & typConnection.dbcConnector.Date2SQL(.WorkingDate)
-				sSQL &= ", [WorkingHours] = " & CStr(.WorkingHours)
-				sSQL &= ", [HourlyRate] = " & CStr(.HourlyRate)
+				sSQL &= ", [WorkingHours] = " & .WorkingHours.ToString(System.Globalization.CultureInfo.InvariantCulture)
+				sSQL &= ", [HourlyRate] = " & .HourlyRate.ToString(System.Globalization.CultureInfo.InvariantCulture)
 				sSQL &= ", [TypeID] = " & CStr(.TypeID)
 				sSQL &= ", [Override] = " & CStr(.Override)
 				sSQL &= " WHERE "
