@@ -207,20 +207,20 @@ Public Class clsSubcontractorPaymentHeader
                 '''' SubcontractorID
                 sSQL &= ", " & .SubcontractorID
                 '''' HourlyRate
-                sSQL &= ", " & .HourlyRate
+                sSQL &= ", " & .HourlyRate.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 '''' Notes
                 sSQL &= ", " & typConnection.dbcConnector.Str2SQL(.Notes)
 
                 '''' TotalDeliveryHours
-                sSQL &= ", " & .TotalDeliveryHours
+                sSQL &= ", " & .TotalDeliveryHours.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 '''' TotalPickupHours
-                sSQL &= ", " & .TotalPickupHours
+                sSQL &= ", " & .TotalPickupHours.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 '''' TotalDeliveryCost
-                sSQL &= ", " & .TotalDeliveryCost
+                sSQL &= ", " & .TotalDeliveryCost.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 '''' TotalPickupCost
-                sSQL &= ", " & .TotalPickupCost
+                sSQL &= ", " & .TotalPickupCost.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 '''' TotalAmount
-                sSQL &= ", " & .TotalAmount
+                sSQL &= ", " & .TotalAmount.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 '''' StatusID
                 sSQL &= ", " & .StatusID
                 '''' GLLocationID
@@ -230,9 +230,9 @@ Public Class clsSubcontractorPaymentHeader
                 '''' LastUpdatedBy
                 sSQL &= ", " & .LastUpdatedBy
                 '''' NetAmount
-                sSQL &= ", " & .NetAmount
+                sSQL &= ", " & .NetAmount.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 '''' TotalTax
-                sSQL &= ", " & .TotalTax
+                sSQL &= ", " & .TotalTax.ToString(System.Globalization.CultureInfo.InvariantCulture)
 
                 '''' CreatedDate
                 sSQL &= ", getdate() "
@@ -267,28 +267,28 @@ Public Class clsSubcontractorPaymentHeader
                 '''' SubcontractorID
                 sSQL &= ", [SubcontractorID] = " & .SubcontractorID
                 '''' HourlyRate
-                sSQL &= ", [HourlyRate] = " & .HourlyRate
+                sSQL &= ", [HourlyRate] = " & .HourlyRate.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 '''' Notes
                 sSQL &= ", [Notes] = " & typConnection.dbcConnector.Str2SQL(.Notes)
 
                 '''' TotalDeliveryHours
-                sSQL &= ", [TotalDeliveryHours] = " & .TotalDeliveryHours
+                sSQL &= ", [TotalDeliveryHours] = " & .TotalDeliveryHours.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 '''' TotalPickupHours
-                sSQL &= ", [TotalPickupHours] = " & .TotalPickupHours
+                sSQL &= ", [TotalPickupHours] = " & .TotalPickupHours.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 '''' TotalDeliveryCost
-                sSQL &= ", [TotalDeliveryCost] = " & .TotalDeliveryCost
+                sSQL &= ", [TotalDeliveryCost] = " & .TotalDeliveryCost.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 '''' TotalPickupCost
-                sSQL &= ", [TotalPickupCost] = " & .TotalPickupCost
+                sSQL &= ", [TotalPickupCost] = " & .TotalPickupCost.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 '''' TotalAmount
-                sSQL &= ", [TotalAmount] = " & .TotalAmount
+                sSQL &= ", [TotalAmount] = " & .TotalAmount.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 '''' StatusID
                 sSQL &= ", [StatusID] = " & .StatusID
                 '''' GLLocationID
                 sSQL &= ", [GLLocationID] = " & .GLLocationID
                 '''' NetAmount
-                sSQL &= ", [NetAmount] = " & .NetAmount
+                sSQL &= ", [NetAmount] = " & .NetAmount.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 '''' TotalTax
-                sSQL &= ", [TotalTax] = " & .TotalTax
+                sSQL &= ", [TotalTax] = " & .TotalTax.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 '''' LastUpdatedBy
                 sSQL &= ", [LastUpdatedBy] = " & .LastUpdatedBy
                 '''' LastUpdated
@@ -324,17 +324,17 @@ Public Class clsSubcontractorPaymentHeader
                 '''' SubcontractorID
                 sSQL &= "  [SubcontractorID] = " & .SubcontractorID
                 '''' HourlyRate
-                sSQL &= ", [HourlyRate] = " & .HourlyRate
+                sSQL &= ", [HourlyRate] = " & .HourlyRate.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 '''' TotalDeliveryHours
-                sSQL &= ", [TotalDeliveryHours] = " & .TotalDeliveryHours
+                sSQL &= ", [TotalDeliveryHours] = " & .TotalDeliveryHours.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 '''' TotalPickupHours
-                sSQL &= ", [TotalPickupHours] = " & .TotalPickupHours
+                sSQL &= ", [TotalPickupHours] = " & .TotalPickupHours.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 '''' TotalDeliveryCost
-                sSQL &= ", [TotalDeliveryCost] = " & .TotalDeliveryCost
+                sSQL &= ", [TotalDeliveryCost] = " & .TotalDeliveryCost.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 '''' TotalPickupCost
-                sSQL &= ", [TotalPickupCost] = " & .TotalPickupCost
+                sSQL &= ", [TotalPickupCost] = " & .TotalPickupCost.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 '''' TotalAmount
-                sSQL &= ", [TotalAmount] = " & .TotalAmount
+                sSQL &= ", [TotalAmount] = " & .TotalAmount.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 '''' StatusID
                 sSQL &= ", [StatusID] = " & .StatusID
                 '''' GLLocationID
@@ -344,9 +344,9 @@ Public Class clsSubcontractorPaymentHeader
                 '''' LastUpdated
                 sSQL &= ", [LastUpdated] = getdate() "
                 '''' NetAmount
-                sSQL &= ", [NetAmount] = " & .NetAmount
+                sSQL &= ", [NetAmount] = " & .NetAmount.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 '''' TotalTax
-                sSQL &= ", [TotalTax] = " & .TotalTax
+                sSQL &= ", [TotalTax] = " & .TotalTax.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 '''' Printed
                 sSQL &= ", [Printed] = " & CType(.Printed, Integer)
                 sSQL &= " WHERE "
