@@ -58,7 +58,7 @@ Public Class clsSupportEmail
                         ' in the task columns.
                         If (Not lstNoteIDAlreadyAdded.Contains(dr("SupportNotesID"))) Then
 
-                            If dr("SupportNoteFollowUpOverDueDays") > 0 OrElse dr("SupportNoteEstCompleteOverDueDays") > 0 Then
+                            If (dr("SupportNoteFollowUpOverDueDays") > 0 OrElse dr("SupportNoteEstCompleteOverDueDays") > 0) AndAlso Not IsDBNull(dr("NoteNumRemindersSent")) AndAlso dr("NoteNumRemindersSent") = 0 Then
 
                                 Dim typNote As New clsNoteTasks
                                 typNote.TxnNo = dr("TxnNo")
@@ -79,7 +79,7 @@ Public Class clsSupportEmail
                         ' below.
                         Dim lTaskID As Long = Val(dr("SupportTaskID").ToString)
                         If lTaskID <> 0 AndAlso Not lstTaskIDAlreadyAdded.Contains(lTaskID) Then
-                            If dr("SupportTaskFollowUpOverDueDays") > 0 Then
+                            If dr("SupportTaskFollowUpOverDueDays") > 0 AndAlso Not IsDBNull(dr("TaskNumRemindersSent")) AndAlso dr("TaskNumRemindersSent") = 0 Then
                                 Dim objTask As New clsNoteTasks
                                 objTask.TxnNo = dr("TxnNo")
                                 objTask.NoteID = dr("SupportNotesID")
@@ -92,6 +92,7 @@ Public Class clsSupportEmail
                     Next
 
                     Using objNote As New clsEmailLog.SupportNote(typConnection)
+                        FindSupportIssuesThatNeedReminders = True
                         For Each objNote_Send_Reminder As clsNoteTasks In lstNoteReminders
                             ' The return value doubles as the loop status: a failed email or
                             ' failed flag update stops the remaining note reminders, but the task
@@ -107,6 +108,7 @@ Public Class clsSupportEmail
                             End If
                             If Not FindSupportIssuesThatNeedReminders Then Exit For
                         Next
+                        Dim blnNoteRemindersSent As Boolean = FindSupportIssuesThatNeedReminders
                         For Each dr As clsNoteTasks In lstTaskReminders
                             FindSupportIssuesThatNeedReminders = objNote.EmailSupportReminder(dr.NoteID, dr.TaskID, dr.TxnNo, "")
                             If FindSupportIssuesThatNeedReminders Then
@@ -116,7 +118,9 @@ Public Class clsSupportEmail
                             End If
                             If Not FindSupportIssuesThatNeedReminders Then Exit For
                         Next
+                        If Not blnNoteRemindersSent Then FindSupportIssuesThatNeedReminders = False
                     End Using
+                    Return FindSupportIssuesThatNeedReminders
 
                 ' An empty result means nothing is overdue, which counts as success.
                 Case TrueFalseErrorType.True
@@ -336,8 +340,8 @@ Public Class clsSupportEmail
     ''' <summary>
     ''' Sends each pair as one email with the same title: Key is the receiver, Value the body.
     ''' Returns False for an empty list, when the user declines the default sender, or on error;
-    ''' otherwise True once every message has been passed to SendMail, whose results are not
-    ''' checked.
+    ''' otherwise True once every message with a receiver has been passed to SendMail, whose
+    ''' results are not checked.
     ''' </summary>
     Public Shared Function SendIndividualEmails(ByVal sSupportNo As String, ByVal lstEmailsToSend As List(Of KeyValuePair(Of String, String)), ByVal typConnection As IConnectionVars) As Boolean
         Try
@@ -364,6 +368,7 @@ Public Class clsSupportEmail
                     ' default-receiver prompt is skipped.
                     If sEmailReceiver = "" And Not clsTestingMode.TestingMode Then
                         sEmailReceiver = ShouldSendToDefaultEmailAddress(typUser, typConnection)
+                        If sEmailReceiver = "" Then Continue For
                     End If
                     If Not clsTestingMode.TestingMode Then
                         mailHandler.SendMail(sEmailTitle, cEmail.Value, sEmailSender, sEmailReceiver, "", "", True, Nothing)
