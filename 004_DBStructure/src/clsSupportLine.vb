@@ -135,9 +135,9 @@ Public Class clsSupportLine
             strSQL = strSQL & ", " & typTempSupportLine.TypeID
             strSQL = strSQL & ", " & typConnection.dbcConnector.Date2SQL(typTempSupportLine.TransactionDate)
             strSQL = strSQL & ", " & typConnection.dbcConnector.Str2SQL(typTempSupportLine.LineDetail)
-            strSQL = strSQL & ", " & typTempSupportLine.Hours
-            strSQL = strSQL & ", " & typTempSupportLine.Rate
-            strSQL = strSQL & ", " & typTempSupportLine.Extension
+            strSQL = strSQL & ", " & typTempSupportLine.Hours.ToString(System.Globalization.CultureInfo.InvariantCulture)
+            strSQL = strSQL & ", " & typTempSupportLine.Rate.ToString(System.Globalization.CultureInfo.InvariantCulture)
+            strSQL = strSQL & ", " & typTempSupportLine.Extension.ToString(System.Globalization.CultureInfo.InvariantCulture)
             ' EnteredByID comes from the handler's current UserID, not from the line. Because a
             ' save reinserts every line, each line ends up recorded as entered by the user who
             ' saved.
@@ -169,9 +169,9 @@ Public Class clsSupportLine
             strSQL = strSQL & ", [TypeID] = " & typTempSupportLine.TypeID
             strSQL = strSQL & ", [TransactionDate] = " & typConnection.dbcConnector.Date2SQL(typTempSupportLine.TransactionDate)
             strSQL = strSQL & ", [LineDetail] = " & typConnection.dbcConnector.Str2SQL(typTempSupportLine.LineDetail)
-            strSQL = strSQL & ", [Hours] = " & typTempSupportLine.Hours
-            strSQL = strSQL & ", [Rate] = " & typTempSupportLine.Rate
-            strSQL = strSQL & ", [Extension] = " & typTempSupportLine.Extension
+            strSQL = strSQL & ", [Hours] = " & typTempSupportLine.Hours.ToString(System.Globalization.CultureInfo.InvariantCulture)
+            strSQL = strSQL & ", [Rate] = " & typTempSupportLine.Rate.ToString(System.Globalization.CultureInfo.InvariantCulture)
+            strSQL = strSQL & ", [Extension] = " & typTempSupportLine.Extension.ToString(System.Globalization.CultureInfo.InvariantCulture)
             ' As in the insert, the current UserID replaces the line's EnteredByID.
             strSQL = strSQL & ", [EnteredByID] = " & typConnection.chlHandler.UserID
             strSQL = strSQL & ", [LastUpdated] = getdate() "
