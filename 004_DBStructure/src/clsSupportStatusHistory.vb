@@ -189,32 +189,41 @@ Public Class clsSupportStatusHistory
 
 
     ''' <summary>
-    ''' Replaces the note's status history the same way SaveSupportLines replaces its lines: one
-    ''' delete, then one ExecTransaction insert per element, stopping at the first insert that
-    ''' returns False.
+    ''' Replaces the note's status history: one delete, then one insert per element, all sent
+    ''' together in a single ExecTransaction call, in the caller's transaction or else in one of
+    ''' its own.
     ''' </summary>
     Public Shared Function SaveSupportStatusHistorys(ByVal typSupportNote As cls_Support_Notes, ByVal typConnection As IConnectionVars) As Boolean
         'Deletes all existing Status History of this Support Note
         Dim sSQL As String = ""
         Dim n As Integer
         Dim blnResult As Boolean
+        Dim bIsTxnLocal As Boolean = False
         Try
             sSQL = GetSQL_Delete_SupportStatusHistory(typSupportNote.ID, typConnection)
-            blnResult = typConnection.dbcConnector.ExecTransaction(sSQL)
-            ' A failed delete stops the save before any insert, and False is returned.
-            If blnResult = False Then Return False
             'Loops through all the array of Status History attached to this Support Note
             For n = 0 To typSupportNote.SupportStatusHistory.Length - 1
                 ' The insert reads SupportNoteID from the entry, so each element is stamped with
                 ' the note's ID before its insert is built.
                 typSupportNote.SupportStatusHistory(n).SupportNoteID = typSupportNote.ID
-                sSQL = GetSQL_Insert_SupportStatusHistory(typSupportNote.SupportStatusHistory(n), typConnection)
-                blnResult = typConnection.dbcConnector.ExecTransaction(sSQL)
-                If blnResult = False Then
-                    Exit For
-                End If
+                sSQL = sSQL & "; " & GetSQL_Insert_SupportStatusHistory(typSupportNote.SupportStatusHistory(n), typConnection)
             Next
+            ' The delete and all inserts run in one transaction, so a failure keeps the old history.
+            If Not typConnection.dbcConnector.IsInTransaction Then
+                bIsTxnLocal = typConnection.dbcConnector.BeginTransaction()
+                If bIsTxnLocal = False Then Return False
+            End If
+            blnResult = typConnection.dbcConnector.ExecTransaction(sSQL)
+            If bIsTxnLocal Then
+                If blnResult Then
+                    blnResult = typConnection.dbcConnector.CommitTransaction()
+                Else
+                    typConnection.dbcConnector.RollbackTransaction()
+                End If
+                bIsTxnLocal = False
+            End If
         Catch ex As Exception
+            If bIsTxnLocal Then typConnection.dbcConnector.RollbackTransaction()
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
             Return False
         End Try
