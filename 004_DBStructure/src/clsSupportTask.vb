@@ -421,6 +421,7 @@ Public Class clsSupportTask
                 If bWithinTxn = False Then
                     bIsTxnLocal = typConnection.dbcConnector.BeginTransaction()
                     bSuccess = bIsTxnLocal
+                    If bSuccess = False Then Exit Try
                 End If
                 For Each iCurrentSupportTaskID As Long In typSupportTasks.Keys
                     ' The filter is checked against the task's ID property, not the dictionary
