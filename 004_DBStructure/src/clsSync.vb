@@ -8,7 +8,7 @@ Public Class clsSync
     Implements ISyncConfigMethod
 
     Private _gchlHandler As Handler
-    Const formatDateTimeOffset As String = "yyyy-MM-dd hh:mm:ss tt zzz"
+    Const formatDateTimeOffset As String = "yyyy-MM-dd HH:mm:ss zzz"
     Public Event PropertyChanged As System.ComponentModel.PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
     Public Function PropertyChangedEventHandler(name As String)
         'This function will raise the event for whatever string value is passed. So for public properties that are bound to a UI control we will call 
@@ -189,12 +189,13 @@ Public Class clsSync
                 Return syncResult
             End If
             Dim lastGUID As Guid = Guid.Empty
+            Dim lastID As Long = 0
             If ds.Tables.Count > 0 Then
                 Dim dt As DataTable = ds.Tables(0)
                 If dt.Rows.Count > 0 And dt.Rows.Count = chunkSize Then
                     Dim lastRow As DataRow = dt.Rows(dt.Rows.Count - 1)
                     If bSyncByID Then
-                        Dim lastID As Long = CLng(lastRow("ID"))
+                        lastID = CLng(lastRow("ID"))
                     Else
                         lastGUID = CType(lastRow("GUID"), Guid)
                     End If
@@ -207,7 +208,7 @@ Public Class clsSync
             End If
             syncResult.Data = ds
             syncResult.LastSyncGUID = lastGUID
-            syncResult.LastSyncID = lastSyncID
+            syncResult.LastSyncID = lastID
             syncResult.IsSuccessful = True
             Return syncResult
         Catch ex As Exception
@@ -314,7 +315,7 @@ Public Class clsSync
                         Dim strGUID As String = String.Empty
                         Dim strLookUpValue As String = String.Empty
                         If syncFieldAttributes.GUIDLookup = False And syncFieldAttributes.LookUpFieldName = "" Or bSyncByID Then
-                            strGUID = row(fieldName)
+                            strGUID = If(TypeOf row(fieldName) Is Decimal OrElse TypeOf row(fieldName) Is Double, Convert.ToString(row(fieldName), System.Globalization.CultureInfo.InvariantCulture), CStr(row(fieldName)))
                             strLookUpValue = GetValue(typConnection, field, strGUID, row, syncConfig)
                             If syncFieldAttributes.DBFieldDataType = String.Empty Then
                                 sqlValues.AppendLine($"{strLookUpValue},")
@@ -343,6 +344,7 @@ Public Class clsSync
                         End If
                     End If
                 ElseIf syncFieldAttributes.LastSync Then
+                    sqlColumns.Append("[" & fieldName & "],")
                     sqlValues.AppendLine(" SYSDATETIMEOFFSET(),")
                 End If
             Next
@@ -373,12 +375,12 @@ Public Class clsSync
                 Dim syncFieldAttributes As cls_Sync.Field = theClassField.FieldAttributes
                 If (syncFieldAttributes IsNot Nothing AndAlso (syncFieldAttributes.Sync OrElse bSyncByID AndAlso syncFieldAttributes.DBFieldName = "ID")) And Not syncFieldAttributes.SyncKey And Not syncFieldAttributes.LastSync Then
                     If row(fieldName) Is DBNull.Value Then
-                        sql.Append("[" & theClassField.Name & "]" & " = NULL,")
+                        sql.Append("[" & fieldName & "]" & " = NULL,")
                     Else
                         Dim strGUID As String = String.Empty
                         Dim strLookUpValue As String = String.Empty
                         If syncFieldAttributes.GUIDLookup = False And syncFieldAttributes.LookUpFieldName = "" Or bSyncByID Then
-                            strGUID = row(fieldName)
+                            strGUID = If(TypeOf row(fieldName) Is Decimal OrElse TypeOf row(fieldName) Is Double, Convert.ToString(row(fieldName), System.Globalization.CultureInfo.InvariantCulture), CStr(row(fieldName)))
                             strLookUpValue = GetValue(typConnection, theClassField, strGUID, row, syncConfig)
                             If syncFieldAttributes.DBFieldDataType = String.Empty Then
                                 sql.AppendLine($"[{fieldName}] = {strLookUpValue},")
@@ -464,6 +466,7 @@ Public Class clsSync
                     If classField.FieldAttributes.DBFieldDataType = "VARBINARY(MAX)" Then
                         Dim bytes As Byte() = Convert.FromBase64String(row(classField.Name))
                         Dim stream As New System.IO.MemoryStream(bytes)
+                        strValue = "0x" & BitConverter.ToString(bytes).Replace("-", "")
                     Else
                         strValue = typConnection.dbcConnector.Str2SQL(dbValue)
                     End If
@@ -478,6 +481,7 @@ Public Class clsSync
                 Case GetType(System.Drawing.Image)
                     Dim bytes As Byte() = Convert.FromBase64String(row(classField.Name))
                     Dim stream As New System.IO.MemoryStream(bytes)
+                    strValue = "0x" & BitConverter.ToString(bytes).Replace("-", "")
                 Case Else
                     If classField.FieldType.BaseType = GetType([Enum]) Then
                         strValue = Val(dbValue)
@@ -513,7 +517,7 @@ Public Class clsSync
                     syncResult.Message = ex.ToString()
                     syncResults.Add(syncResult)
                 End Try
-                syncResults.Add(syncResult)
+                If Not syncResults.Contains(syncResult) Then syncResults.Add(syncResult)
 
             Next
             Return syncResults
