@@ -25,6 +25,12 @@ Public Class clsSyncConfig
                 For Each typDataRow As DataRow In .Rows
                     If typDataRow.RowState <> DataRowState.Unchanged Then
                         Dim typSyncConfig As New cls_SyncConfig
+                        If typDataRow.RowState = DataRowState.Modified Then
+                            Dim dtsStored As DataSet = typConnection.dbcConnector.GetDataSet(GetSQL_SyncConfigExtra(typConnection, "") & " AND SyncConfig.[ID] = " & Val(typDataRow.Item("ID").ToString))
+                            If typConnection.dbcConnector.DatasetIsEmpty(dtsStored) = TrueFalseErrorType.FalseValue Then
+                                typSyncConfig = GetSyncConfigObject(typConnection, dtsStored.Tables(0).Rows(0))
+                            End If
+                        End If
                         With typDataRow
                             typSyncConfig.ID = .Item("ID")
                             typSyncConfig.FullClassName = .Item("ClassName").ToString
@@ -33,7 +39,9 @@ Public Class clsSyncConfig
                             Else
                                 typSyncConfig.SyncDirectionParamID = .Item("SyncDirectionParamID").ToString
                             End If
-                            typSyncConfig.SyncRequestDateTime = New DateTimeOffset(2000, 1, 1, 0, 0, 0, New TimeSpan(10, 0, 0))
+                            If typSyncConfig.SyncRequestDateTime = Nothing Then
+                                typSyncConfig.SyncRequestDateTime = New DateTimeOffset(2000, 1, 1, 0, 0, 0, New TimeSpan(10, 0, 0))
+                            End If
                             If typSyncConfig.LastGetSyncDateTime = Nothing Then
                                 typSyncConfig.LastGetSyncDateTime = New DateTimeOffset(2000, 1, 1, 0, 0, 0, New TimeSpan(10, 0, 0))
                             End If
@@ -497,11 +505,11 @@ Public Class clsSyncConfig
                 End If
                 stbSQL &= "  " & typConnection.dbcConnector.Str2SQL(.FullClassName)
                 stbSQL &= ", " & typConnection.dbcConnector.Str2SQL(.SyncDirectionParamID)
-                stbSQL &= ", '" & .SyncRequestDateTime.ToString("yyyy-MM-dd hh:mm:ss tt zzz") & "'"
-                stbSQL &= ", '" & .LastUpdated.ToString("yyyy-MM-dd hh:mm:ss tt zzz") & "'"
-                stbSQL &= ", '" & .LastGetSyncDateTime.ToString("yyyy-MM-dd hh:mm:ss tt zzz") & "'"
+                stbSQL &= ", '" & .SyncRequestDateTime.ToString("yyyy-MM-dd hh:mm:ss tt zzz", System.Globalization.CultureInfo.InvariantCulture) & "'"
+                stbSQL &= ", '" & .LastUpdated.ToString("yyyy-MM-dd hh:mm:ss tt zzz", System.Globalization.CultureInfo.InvariantCulture) & "'"
+                stbSQL &= ", '" & .LastGetSyncDateTime.ToString("yyyy-MM-dd hh:mm:ss tt zzz", System.Globalization.CultureInfo.InvariantCulture) & "'"
                 stbSQL &= ", " & typConnection.dbcConnector.Str2SQL(.LastGetSyncGUID.ToString)
-                stbSQL &= ", '" & .LastPostSyncDateTime.ToString("yyyy-MM-dd hh:mm:ss tt zzz") & "'"
+                stbSQL &= ", '" & .LastPostSyncDateTime.ToString("yyyy-MM-dd hh:mm:ss tt zzz", System.Globalization.CultureInfo.InvariantCulture) & "'"
                 stbSQL &= ", " & typConnection.dbcConnector.Str2SQL(.LastPostSyncGUID.ToString)
                 stbSQL &= ", " & .LastPostSyncID
                 stbSQL &= ", " & .LastGetSyncID
@@ -552,11 +560,11 @@ Public Class clsSyncConfig
                 stbSQL &= " SET "
                 stbSQL &= "  [ClassName] = " & typConnection.dbcConnector.Str2SQL(.FullClassName)
                 stbSQL &= ", [SyncDirectionParamID] = " & typConnection.dbcConnector.Str2SQL(.SyncDirectionParamID)
-                stbSQL &= ", [SyncRequestDateTime] = '" & .SyncRequestDateTime.ToString("yyyy-MMM-dd hh:mm:ss tt zzz") & "'"
+                stbSQL &= ", [SyncRequestDateTime] = '" & .SyncRequestDateTime.ToString("yyyy-MMM-dd hh:mm:ss tt zzz", System.Globalization.CultureInfo.InvariantCulture) & "'"
                 stbSQL &= ", [LastUpdated] = SYSDATETIMEOFFSET()"
-                stbSQL &= ", [LastGetSyncDateTime] = '" & typSyncConfig.LastGetSyncDateTime.ToString("yyyy-MMM-dd hh:mm:ss tt zzz") & "'"
+                stbSQL &= ", [LastGetSyncDateTime] = '" & typSyncConfig.LastGetSyncDateTime.ToString("yyyy-MMM-dd hh:mm:ss tt zzz", System.Globalization.CultureInfo.InvariantCulture) & "'"
                 stbSQL &= ", [LastGetSyncGUID] = " & typConnection.dbcConnector.Str2SQL(.LastGetSyncGUID.ToString)
-                stbSQL &= ", [LastPostSyncDateTime] = '" & typSyncConfig.LastPostSyncDateTime.ToString("yyyy-MMM-dd hh:mm:ss tt zzz") & "'"
+                stbSQL &= ", [LastPostSyncDateTime] = '" & typSyncConfig.LastPostSyncDateTime.ToString("yyyy-MMM-dd hh:mm:ss tt zzz", System.Globalization.CultureInfo.InvariantCulture) & "'"
                 stbSQL &= ", [LastPostSyncGUID] = " & typConnection.dbcConnector.Str2SQL(.LastPostSyncGUID.ToString)
                 stbSQL &= ", [LastPostSyncID] = " & .LastPostSyncID
                 stbSQL &= ", [LastGetSyncID] = " & .LastGetSyncID
@@ -736,7 +744,7 @@ Public Class clsSyncConfig
             GetSQL_SyncConfigExtra &= " ON SyncConfig.SyncDirectionParamID = Param.ID "
             GetSQL_SyncConfigExtra &= " LEFT JOIN WMS_Warehouse "
             GetSQL_SyncConfigExtra &= " ON SyncConfig.WarehouseID = WMS_Warehouse.ID "
-            GetSQL_SyncConfigExtra &= " WHERE SyncConfig.WarehouseId IN (" & sWarehouse & ")"
+            GetSQL_SyncConfigExtra &= " WHERE SyncConfig.WarehouseId IN (" & If(sWarehouse = String.Empty, "NULL", sWarehouse) & ")"
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
             Return ""
@@ -746,7 +754,10 @@ Public Class clsSyncConfig
     Public Shared Function GetSyncConfig(lSyncConfigID As Long, typConnection As LANTAVIA.Interfaces.IConnectionVars) As cls_SyncConfig
         GetSyncConfig = New cls_SyncConfig
         Try
-            GetSyncConfig = clsSyncConfig.GetSyncConfig(typConnection, " WHERE [ID] = " & lSyncConfigID)
+            Dim dtsID As DataSet = typConnection.dbcConnector.GetDataSet("SELECT GUID FROM SyncConfig WHERE [ID] = " & lSyncConfigID)
+            If typConnection.dbcConnector.DatasetIsEmpty(dtsID) = TrueFalseErrorType.FalseValue AndAlso Not IsDBNull(dtsID.Tables(0).Rows(0).Item("GUID")) Then
+                GetSyncConfig = clsSyncConfig.GetSyncConfig(typConnection, dtsID.Tables(0).Rows(0).Item("GUID").ToString)
+            End If
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
@@ -968,7 +979,7 @@ Public Class clsSyncConfig
                     Return False
                 End If
                 If dtsResults.Tables(0).Rows.Count = 0 Then
-                    Return True
+                    Continue For
                 End If
 
                 For Each drInvoiceRow As DataRow In dtsResults.Tables(0).Rows
@@ -1120,7 +1131,10 @@ Public Class clsSyncConfig
             sbSQL.AppendLine(GetSQL_GUIDValues(lstProcessResults))
             sbSQL.AppendLine(") AS RESULTS(GUID) ON RESULTS.GUID = SalesOrder.GUID ")
 
-            typConnection.dbcConnector.ExecSQL(sbSQL.ToString)
+            If Not typConnection.dbcConnector.ExecSQL(sbSQL.ToString) Then
+                typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                Return False
+            End If
             Return True
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
@@ -1157,6 +1171,7 @@ Public Class clsSyncConfig
             sbSQL.AppendLine(")")
 
             typConnection.dbcConnector.ExecSQL(sbSQL.ToString)
+            sbSQL.Clear()
             sbSQL.AppendLine("SELECT DISTINCT SalesOrderLine.WarehouseID FROM SalesOrderLine INNER JOIN (")
             sbSQL.AppendLine(GetSQL_GUIDValues(lstProcessResults))
             sbSQL.AppendLine(") AS RESULTS(GUID) ON RESULTS.GUID = SalesOrderLine.GUID ")
@@ -1314,9 +1329,8 @@ Public Class clsSyncConfig
                 Return True
             End If
 
-            typConnection.dbcConnector.BypassSafetyChecks = True
-
             For Each drfixRow As DataRow In dtsScripts.Tables(0).Rows
+                typConnection.dbcConnector.BypassSafetyChecks = True
                 typConnection.dbcConnector.BeginTransaction()
                 'For some reason I'm unable to determine, when the script content has to be changed, it acts as if the text from the latest version is missing the first line
                 'To bypass this we added all the scripts that must be run in over and over to run on last line resolving this. So, now we need to split the entry by GO --RUNTOLINE
@@ -1733,7 +1747,7 @@ Public Class clsSyncConfig
             'Look for class-level dependancies
             For Each sClassConfig As cls_SyncConfig In syncConfigList.ToList
                 'Check if the config has Configured Class Level Dependants
-                If sClassConfig.SyncConfigClassAttributes.ClassLevelDependants <> String.Empty AndAlso sClassConfig.SyncConfigClassAttributes.ClassLevelDependants IsNot Nothing Then
+                If sClassConfig.SyncConfigClassAttributes IsNot Nothing AndAlso sClassConfig.SyncConfigClassAttributes.ClassLevelDependants <> String.Empty AndAlso sClassConfig.SyncConfigClassAttributes.ClassLevelDependants IsNot Nothing Then
                     Dim classLevelDependants As List(Of String) = sClassConfig.SyncConfigClassAttributes.ClassLevelDependants.Split(";").ToList
                     If classLevelDependants.Count > 0 Then
                         For Each classLevelDependant As String In classLevelDependants
