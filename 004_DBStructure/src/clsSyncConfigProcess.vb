@@ -308,7 +308,7 @@ Public Class clsSyncConfigProcess
            Try
                ' The result replaces the empty instance above, so it can still be Nothing if the
                ' overload fails.
-               typSyncConfigProcess = GetSyncConfigProcess(" WHERE [ID] = " & lSyncConfigProcessID, typConnection)
+               typSyncConfigProcess = GetSyncConfigProcess(" WHERE S.[ID] = " & lSyncConfigProcessID, typConnection)
 
            Catch ex As Exception
                typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
