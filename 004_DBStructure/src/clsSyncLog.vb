@@ -112,8 +112,6 @@ Public Class clsSyncLog
             GetSQL_Insert_SyncLog += ", " & typConnection.dbcConnector.Str2SQL(Left(message, 500))
             GetSQL_Insert_SyncLog += " ) "
 
-            typConnection.dbcConnector.ExecSQL(GetSQL_Insert_SyncLog)
-
         Catch ex As Exception
             ' Returns a LogCriticalError call so the caller logs the failure rather than
             ' running a partial insert.
