@@ -97,11 +97,11 @@ Public Class clsSyncLogStatus
                 GetSQL_Insert_SyncLogStatus += " VALUES "
                 GetSQL_Insert_SyncLogStatus += " ( "
                 GetSQL_Insert_SyncLogStatus += "  " & typConnection.dbcConnector.Str2SQL(.ClassName)
-                ' The text follows the current culture. MMM is the abbreviated month name, hh is a
+                ' The text uses the invariant culture. MMM is the abbreviated month name, hh is a
                 ' 12-hour clock with tt giving AM/PM, and zzz is the UTC offset. For example,
                 ' 14:07:09 at +01:00 is written as 02:07:09 PM +01:00.
-                GetSQL_Insert_SyncLogStatus += ", " & typConnection.dbcConnector.Str2SQL(.SyncRequestDateTime.ToString("yyyy-MMM-dd hh:mm:ss tt zzz"))
-                GetSQL_Insert_SyncLogStatus += ", " & typConnection.dbcConnector.Str2SQL(.LastGetSyncDateTime.ToString("yyyy-MMM-dd hh:mm:ss tt zzz"))
+                GetSQL_Insert_SyncLogStatus += ", " & typConnection.dbcConnector.Str2SQL(.SyncRequestDateTime.ToString("yyyy-MMM-dd hh:mm:ss tt zzz", System.Globalization.CultureInfo.InvariantCulture))
+                GetSQL_Insert_SyncLogStatus += ", " & typConnection.dbcConnector.Str2SQL(.LastGetSyncDateTime.ToString("yyyy-MMM-dd hh:mm:ss tt zzz", System.Globalization.CultureInfo.InvariantCulture))
                 ' Guids are written as their string form through Str2SQL, like the other text
                 ' values.
                 GetSQL_Insert_SyncLogStatus += ", " & typConnection.dbcConnector.Str2SQL(.LastGetSyncGUID.ToString)
@@ -109,7 +109,7 @@ Public Class clsSyncLogStatus
                 ' literals.
                 GetSQL_Insert_SyncLogStatus += ", " & .WarehouseID
                 GetSQL_Insert_SyncLogStatus += ", " & .SyncStatus
-                GetSQL_Insert_SyncLogStatus += ", " & typConnection.dbcConnector.Str2SQL(.LastPostSyncDateTime.ToString("yyyy-MMM-dd hh:mm:ss tt zzz"))
+                GetSQL_Insert_SyncLogStatus += ", " & typConnection.dbcConnector.Str2SQL(.LastPostSyncDateTime.ToString("yyyy-MMM-dd hh:mm:ss tt zzz", System.Globalization.CultureInfo.InvariantCulture))
                 GetSQL_Insert_SyncLogStatus += ", " & typConnection.dbcConnector.Str2SQL(.LastPostSyncGUID.ToString)
                 GetSQL_Insert_SyncLogStatus += ", " & .SyncConfigID
                 GetSQL_Insert_SyncLogStatus += " ) "
@@ -127,12 +127,12 @@ Public Class clsSyncLogStatus
                 GetSQL_Update_SyncLogStatus = " UPDATE [SyncLogStatus] "
                 GetSQL_Update_SyncLogStatus += " SET "
                 GetSQL_Update_SyncLogStatus += "  [ClassName] = " & typConnection.dbcConnector.Str2SQL(.ClassName)
-                GetSQL_Update_SyncLogStatus += ", [SyncRequestDateTime] = " & typConnection.dbcConnector.Str2SQL(.SyncRequestDateTime.ToString("yyyy-MMM-dd hh:mm:ss tt zzz"))
-                GetSQL_Update_SyncLogStatus += ", [LastGetSyncDateTime] = " & typConnection.dbcConnector.Str2SQL(.LastGetSyncDateTime.ToString("yyyy-MMM-dd hh:mm:ss tt zzz"))
+                GetSQL_Update_SyncLogStatus += ", [SyncRequestDateTime] = " & typConnection.dbcConnector.Str2SQL(.SyncRequestDateTime.ToString("yyyy-MMM-dd hh:mm:ss tt zzz", System.Globalization.CultureInfo.InvariantCulture))
+                GetSQL_Update_SyncLogStatus += ", [LastGetSyncDateTime] = " & typConnection.dbcConnector.Str2SQL(.LastGetSyncDateTime.ToString("yyyy-MMM-dd hh:mm:ss tt zzz", System.Globalization.CultureInfo.InvariantCulture))
                 GetSQL_Update_SyncLogStatus += ", [LastGetSyncGUID] = " & typConnection.dbcConnector.Str2SQL(.LastGetSyncGUID.ToString)
                 GetSQL_Update_SyncLogStatus += ", [WarehouseID] = " & .WarehouseID
                 GetSQL_Update_SyncLogStatus += ", [SyncStatus] = " & .SyncStatus
-                GetSQL_Update_SyncLogStatus += ", [LastPostSyncDateTime] = " & typConnection.dbcConnector.Str2SQL(.LastPostSyncDateTime.ToString("yyyy-MMM-dd hh:mm:ss tt zzz"))
+                GetSQL_Update_SyncLogStatus += ", [LastPostSyncDateTime] = " & typConnection.dbcConnector.Str2SQL(.LastPostSyncDateTime.ToString("yyyy-MMM-dd hh:mm:ss tt zzz", System.Globalization.CultureInfo.InvariantCulture))
                 GetSQL_Update_SyncLogStatus += ", [LastPostSyncGUID] = " & typConnection.dbcConnector.Str2SQL(.LastPostSyncGUID.ToString)
                 GetSQL_Update_SyncLogStatus += ", [SyncConfigID] = " & .SyncConfigID
                 GetSQL_Update_SyncLogStatus += " WHERE "
