@@ -120,7 +120,7 @@ Partial Public Class clsTMSPOD
             Dim lMinutesToUnlock As Long = clsClientPreferences.GetClientPrefDefaultID("MINUTES_TO_UNLOCK_CONSIGNMENT_BY_SERVER", typConnection)
             For Each rowData As DataRow In dsar.Tables(0).Rows
                 Dim dsar3 As DataSet
-                Dim lManifestLineID As Long
+                Dim lManifestLineID As Long = 0
                 trow_CNItemLine = New cls_TMS_POD_CNItemLine
                 trow_CNItemLine.PODID = lNewID
                 trow_CNItemLine.ConsignmentID = CLng(rowData.Item("ConsignmentID"))
@@ -300,6 +300,7 @@ Partial Public Class clsTMSPOD
                     sSQL &= ", DestinationArrivedUserID = " & CStr(lUserID)
                     sSQL &= " Where ID = " & lConsignmentID.ToString & " AND DestinationArrivedDate IS NULL"
                     bStatus = typConnection.dbcConnector.ExecTransaction(sSQL)
+                    If Not bStatus Then Return False
                 End If
 
                 If eLineManifestType <> e_ManifestType.Receival And eLineManifestType <> e_ManifestType.VanTransfer Then
@@ -386,7 +387,7 @@ Partial Public Class clsTMSPOD
             sSQL.AppendLine(String.Format(vbTab & vbTab & "SELECT DISTINCT TransportPackageID, ManifestID FROM PDA_UpdateQueueItems WHERE TransportPackageID > 0 AND PDAUID = {0}", typConnection.dbcConnector.Str2SQL(sPDAUID)))
             sSQL.AppendLine(vbTab & ") AS UpdateQueueItems")
             sSQL.AppendLine(vbTab & "INNER JOIN TMS_TransportPackageLine ON TMS_TransportPackageLine.TransportPackageID = UpdateQueueItems.TransportPackageID")
-            sSQL.AppendLine(vbTab & "LEFT JOIN PDA_UpdateQueueItems ON TMS_TransportPackageLine.TransportPackageID = PDA_UpdateQueueItems.TransportPackageID")
+            sSQL.AppendLine(String.Format(vbTab & "LEFT JOIN PDA_UpdateQueueItems ON TMS_TransportPackageLine.TransportPackageID = PDA_UpdateQueueItems.TransportPackageID AND PDA_UpdateQueueItems.PDAUID = {0}", typConnection.dbcConnector.Str2SQL(sPDAUID)))
             sSQL.AppendLine(vbTab & "AND TMS_TransportPackageLine.ConsignmentID = PDA_UpdateQueueItems.ConsignmentID")
             sSQL.AppendLine(vbTab & "AND TMS_TransportPackageLine.CNItemLineID = PDA_UpdateQueueItems.CNItemLineID")
             sSQL.AppendLine("LEFT JOIN TMS_CNItemLine on TMS_CNItemLine.ID = TMS_TransportPackageLine.CNItemLineID")
