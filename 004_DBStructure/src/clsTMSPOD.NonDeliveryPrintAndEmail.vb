@@ -117,6 +117,7 @@ Partial Public Class clsTMSPOD
                                               , ByRef lstRepriceConsignments As List(Of Long) _
                                               , rowQueue As DataRow _
                                               , typConnection As IConnectionVars) As Boolean
+        Dim lCurrentUserID As Long = typConnection.chlHandler.UserID
         Try
             Dim lManifestLineID As Long
             Dim sSQL As String = ""
@@ -126,7 +127,6 @@ Partial Public Class clsTMSPOD
             Dim dsManifestLinesNonDelivery As DataSet
             Dim lCurrentManifest As Long = 0
             Dim lLastManifest As Long = 0
-            Dim lCurrentUserID As Long = typConnection.chlHandler.UserID
             Dim lPodUserID As Long = rowQueue("UserID")
             Dim lstConsArrivedDateTimeSet As New List(Of Long)
             Dim lstConsSigned As New List(Of Long)
@@ -135,8 +135,7 @@ Partial Public Class clsTMSPOD
             lstRepriceConsignments = New List(Of Long)
 
             ' While processing, the connection's user is switched to the driver on the queue row
-            ' so audit fields record the driver. The original user is restored before the normal
-            ' return.
+            ' so audit fields record the driver. The original user is restored on every return.
             If lPodUserID > 0 Then
                 typConnection.chlHandler.UserID = lPodUserID
             End If
@@ -190,6 +189,12 @@ Partial Public Class clsTMSPOD
                 If _typConsignmentDefaults.GetValue_DefaultValue("DISALLOW_CONSIGNMENT_REATTEMPT") = clsYesNoVar.Yes(typConnection) AndAlso lstConsSigned.Contains(CLng(row("ConsignmentID"))) = False Then
 
                     bOK = clsConsignment.UpdateConsigmmentStatus(CLng(row("ConsignmentID")), eConsignOperStatus.LossNoAuth, typConnection, eConsignFinStatus.NA, True)
+
+                    If Not bOK Then
+
+                        Return False
+
+                    End If
 
                     If Not lstRepriceConsignments.Contains(CLng(row("ConsignmentID"))) Then
 
@@ -348,6 +353,8 @@ Partial Public Class clsTMSPOD
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
             ProcessNonDelivery = False
+        Finally
+            typConnection.chlHandler.UserID = CInt(lCurrentUserID)
         End Try
 
     End Function
