@@ -120,94 +120,97 @@ Partial Public Class clsTMSPOD
                 Case TrueFalseErrorType.False
                     ' One mail object serves every depot and is disposed after the loop.
                     Dim objEmail As New clsMail(strDefaultEmailAddress, typConnection)
-                    For Each dr As DataRow In dsData.Tables(0).Rows
-                        ' A change of depot name ends the previous depot's email. This only works
-                        ' because the query sorts by depot then manifest, so each depot's rows
-                        ' arrive together.
-                        If strDepotName <> dr("DepotName").ToString Then
-                            If strMailBody <> "" Then
-                                strMailBody += "</table></body></html>"
-                                ' Both addresses are checked here, but only the depot appears in
-                                ' the message. The final send below reports each missing address
-                                ' separately.
-                                If strFromEmailAddress = "" Or strDefaultDepotEmailAddress = "" Then
-                                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, $"Could not find a valid default email address for Depot {strDepotName}.", MsgBoxStyle.Critical)
-                                Else
-                                    ' Testing mode changes only the recipient. The depot address
-                                    ' must still be present for the send to go ahead.
-                                    If clsTestingMode.TestingMode Then
-                                        If Not objEmail.SendMail($"Non-Deliveries for {strDepotName} Depot", strMailBody, strFromEmailAddress, clsTestingMode.Email.Receiver, "", "", True, Nothing) Then
-                                            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, objEmail.ErrorException, MsgBoxStyle.Critical)
-                                        End If
+                    Try
+                        For Each dr As DataRow In dsData.Tables(0).Rows
+                            ' A change of depot name ends the previous depot's email. This only works
+                            ' because the query sorts by depot then manifest, so each depot's rows
+                            ' arrive together.
+                            If strDepotName <> dr("DepotName").ToString Then
+                                If strMailBody <> "" Then
+                                    strMailBody += "</table></body></html>"
+                                    ' Both addresses are checked here, but only the depot appears in
+                                    ' the message. The final send below reports each missing address
+                                    ' separately.
+                                    If strFromEmailAddress = "" Or strDefaultDepotEmailAddress = "" Then
+                                        typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, $"Could not find a valid default email address for Depot {strDepotName}.", MsgBoxStyle.Critical)
                                     Else
-                                        If Not objEmail.SendMail($"Non-Deliveries for {strDepotName} Depot", strMailBody, strFromEmailAddress, strDefaultDepotEmailAddress, "", "", True, Nothing) Then
-                                            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, objEmail.ErrorException, MsgBoxStyle.Critical)
+                                        ' Testing mode changes only the recipient. The depot address
+                                        ' must still be present for the send to go ahead.
+                                        If clsTestingMode.TestingMode Then
+                                            If Not objEmail.SendMail($"Non-Deliveries for {strDepotName} Depot", strMailBody, strFromEmailAddress, clsTestingMode.Email.Receiver, "", "", True, Nothing) Then
+                                                typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, objEmail.ErrorException, MsgBoxStyle.Critical)
+                                            End If
+                                        Else
+                                            If Not objEmail.SendMail($"Non-Deliveries for {strDepotName} Depot", strMailBody, strFromEmailAddress, strDefaultDepotEmailAddress, "", "", True, Nothing) Then
+                                                typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, objEmail.ErrorException, MsgBoxStyle.Critical)
+                                            End If
                                         End If
                                     End If
                                 End If
+                                ' The body is cleared even when the send failed or was refused, so one
+                                ' depot's problem does not carry into the next depot's email.
+                                strMailBody = ""
+                                strDepotName = dr("DepotName").ToString
                             End If
-                            ' The body is cleared even when the send failed or was refused, so one
-                            ' depot's problem does not carry into the next depot's email.
-                            strMailBody = ""
-                            strDepotName = dr("DepotName").ToString
-                        End If
-                        ' lManifestID starts at 0, so the first row always opens a manifest
-                        ' section. Each later manifest ID adds its own header and consignment
-                        ' table to the same depot email.
-                        If lManifestID <> dr("ManifestID") Then
-                            ' The address comes from the depot subquery, so every manifest of one
-                            ' depot carries the same value. If it is NULL, ToString gives an empty
-                            ' string and that depot's send is refused below.
-                            strDefaultDepotEmailAddress = dr("EmailAddress").ToString
-                            strMailBody += "<html><head></head><body><br><br>"
-                            strMailBody += "<table style='min-width:400px'>"
-                            strMailBody += "<tr><td style='font-weight:bold' colspan='2'>Manifest Details</td></tr>"
-                            strMailBody &= "<tr><td style='padding: 0px 10px'>Manifest No: </td><td style='padding: 0px 10px'>" & dr("ManifestNumber") & "</td></tr>"
-                            strMailBody &= "<tr><td style='padding: 0px 10px'>Delivery Run: </td><td style='padding: 0px 10px'>" & dr("DeliveryRun") & "</td></tr>"
-                            strMailBody &= "<tr><td style='padding: 0px 10px'>Driver: </td><td style='padding: 0px 10px'>" & dr("DriverName") & "</td></tr>"
-                            strMailBody &= "<tr><td style='padding: 0px 10px'>Vehicle: </td><td style='padding: 0px 10px'>" & dr("VehicleType") & "</td></tr>"
-                            strMailBody &= "<tr><td style='padding: 0px 10px'>Subcontractor: </td><td style='padding: 0px 10px'>" & dr("SubContractor") & "</td></tr>"
-                            strMailBody += "</table><br>"
-                            strMailBody += "<table style='min-width:400px'>"
-                            strMailBody += "<tr><td style='font-weight:bold' colspan='6'>Consignments Not Delivered</td></tr>"
-                            strMailBody += "<tr><td style='padding: 0px 10px'>Consignment</td>"
-                            strMailBody += "<td style='padding: 0px 10px'>Principal</td>"
-                            strMailBody += "<td style='padding: 0px 10px'>Receiver Name</td>"
-                            strMailBody += "<td style='padding: 0px 10px'>Receiver Suburb</td>"
-                            strMailBody += "<td style='padding: 0px 10px'>Reason</td>"
-                            strMailBody += "<td style='padding: 0px 10px'>Items Not Delivered</td></tr>"
-                            lManifestID = dr("ManifestID")
-                        End If
-                        strMailBody += "<tr>"
-                        strMailBody &= "<td style='padding: 0px 10px'>" & dr("ConsignmentNumber") & "</td>"
-                        strMailBody &= "<td style='padding: 0px 10px'>" & dr("DebtorNo") & "</td>"
-                        strMailBody &= "<td style='padding: 0px 10px'>" & dr("ReceiverName") & "</td>"
-                        strMailBody &= "<td style='padding: 0px 10px'>" & dr("ReceiverSuburb") & "</td>"
-                        strMailBody &= "<td style='padding: 0px 10px'>" & dr("NotDeliveredReason") & "</td>"
-                        strMailBody &= "<td style='padding: 0px 10px'>" & dr("ItemsNotDelivered") & "</td>"
-                        strMailBody += "</tr>"
-                    Next
-                    ' The loop sends a depot's email only when the next depot starts, so the last
-                    ' depot's email is sent here.
-                    If strMailBody <> "" Then
-                        strMailBody += "</table></body></html>"
-                        If strFromEmailAddress = "" Then
-                            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, "Could not find a valid from email address on param EMAIL_SETUP for EMAILING_TYPE of Depot_Non_Delivery_Alert ", MsgBoxStyle.Critical)
-                        ElseIf strDefaultDepotEmailAddress = "" Then
-                            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, $"Could not find a valid default to email address for depot {strDepotName}", MsgBoxStyle.Critical)
-                        Else
-                            If clsTestingMode.TestingMode Then
-                                If Not objEmail.SendMail($"Non-Deliveries for {strDepotName} Depot", strMailBody, strFromEmailAddress, clsTestingMode.Email.Receiver, "", "", True, Nothing) Then
-                                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, objEmail.ErrorException, MsgBoxStyle.Critical)
-                                End If
+                            ' lManifestID starts at 0, so the first row always opens a manifest
+                            ' section. Each later manifest ID adds its own header and consignment
+                            ' table to the same depot email.
+                            If lManifestID <> dr("ManifestID") Then
+                                ' The address comes from the depot subquery, so every manifest of one
+                                ' depot carries the same value. If it is NULL, ToString gives an empty
+                                ' string and that depot's send is refused below.
+                                strDefaultDepotEmailAddress = dr("EmailAddress").ToString
+                                strMailBody += "<html><head></head><body><br><br>"
+                                strMailBody += "<table style='min-width:400px'>"
+                                strMailBody += "<tr><td style='font-weight:bold' colspan='2'>Manifest Details</td></tr>"
+                                strMailBody &= "<tr><td style='padding: 0px 10px'>Manifest No: </td><td style='padding: 0px 10px'>" & dr("ManifestNumber") & "</td></tr>"
+                                strMailBody &= "<tr><td style='padding: 0px 10px'>Delivery Run: </td><td style='padding: 0px 10px'>" & dr("DeliveryRun") & "</td></tr>"
+                                strMailBody &= "<tr><td style='padding: 0px 10px'>Driver: </td><td style='padding: 0px 10px'>" & dr("DriverName") & "</td></tr>"
+                                strMailBody &= "<tr><td style='padding: 0px 10px'>Vehicle: </td><td style='padding: 0px 10px'>" & dr("VehicleType") & "</td></tr>"
+                                strMailBody &= "<tr><td style='padding: 0px 10px'>Subcontractor: </td><td style='padding: 0px 10px'>" & dr("SubContractor") & "</td></tr>"
+                                strMailBody += "</table><br>"
+                                strMailBody += "<table style='min-width:400px'>"
+                                strMailBody += "<tr><td style='font-weight:bold' colspan='6'>Consignments Not Delivered</td></tr>"
+                                strMailBody += "<tr><td style='padding: 0px 10px'>Consignment</td>"
+                                strMailBody += "<td style='padding: 0px 10px'>Principal</td>"
+                                strMailBody += "<td style='padding: 0px 10px'>Receiver Name</td>"
+                                strMailBody += "<td style='padding: 0px 10px'>Receiver Suburb</td>"
+                                strMailBody += "<td style='padding: 0px 10px'>Reason</td>"
+                                strMailBody += "<td style='padding: 0px 10px'>Items Not Delivered</td></tr>"
+                                lManifestID = dr("ManifestID")
+                            End If
+                            strMailBody += "<tr>"
+                            strMailBody &= "<td style='padding: 0px 10px'>" & dr("ConsignmentNumber") & "</td>"
+                            strMailBody &= "<td style='padding: 0px 10px'>" & dr("DebtorNo") & "</td>"
+                            strMailBody &= "<td style='padding: 0px 10px'>" & dr("ReceiverName") & "</td>"
+                            strMailBody &= "<td style='padding: 0px 10px'>" & dr("ReceiverSuburb") & "</td>"
+                            strMailBody &= "<td style='padding: 0px 10px'>" & dr("NotDeliveredReason") & "</td>"
+                            strMailBody &= "<td style='padding: 0px 10px'>" & dr("ItemsNotDelivered") & "</td>"
+                            strMailBody += "</tr>"
+                        Next
+                        ' The loop sends a depot's email only when the next depot starts, so the last
+                        ' depot's email is sent here.
+                        If strMailBody <> "" Then
+                            strMailBody += "</table></body></html>"
+                            If strFromEmailAddress = "" Then
+                                typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, "Could not find a valid from email address on param EMAIL_SETUP for EMAILING_TYPE of Depot_Non_Delivery_Alert ", MsgBoxStyle.Critical)
+                            ElseIf strDefaultDepotEmailAddress = "" Then
+                                typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, $"Could not find a valid default to email address for depot {strDepotName}", MsgBoxStyle.Critical)
                             Else
-                                If Not objEmail.SendMail($"Non-Deliveries for {strDepotName} Depot", strMailBody, strFromEmailAddress, strDefaultDepotEmailAddress, "", "", True, Nothing) Then
-                                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, objEmail.ErrorException, MsgBoxStyle.Critical)
+                                If clsTestingMode.TestingMode Then
+                                    If Not objEmail.SendMail($"Non-Deliveries for {strDepotName} Depot", strMailBody, strFromEmailAddress, clsTestingMode.Email.Receiver, "", "", True, Nothing) Then
+                                        typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, objEmail.ErrorException, MsgBoxStyle.Critical)
+                                    End If
+                                Else
+                                    If Not objEmail.SendMail($"Non-Deliveries for {strDepotName} Depot", strMailBody, strFromEmailAddress, strDefaultDepotEmailAddress, "", "", True, Nothing) Then
+                                        typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, objEmail.ErrorException, MsgBoxStyle.Critical)
+                                    End If
                                 End If
                             End If
                         End If
-                    End If
-                    objEmail.Dispose()
+                    Finally
+                        objEmail.Dispose()
+                    End Try
                 ' No matching rows means nothing is sent and no error is raised.
                 Case TrueFalseErrorType.True
             End Select
