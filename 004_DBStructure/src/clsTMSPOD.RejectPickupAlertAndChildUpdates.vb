@@ -135,94 +135,97 @@ Partial Public Class clsTMSPOD
                 Case TrueFalseErrorType.False_
                     Dim clsMailObject As clsMail
                     clsMailObject = New clsMail(strTypeofAlerts, typConnection)
+                    Try
 
-                    For Each row As DataRow In dstDataSet.Tables(0).Rows
-                        ' The depot check must run before the manifest check. At this point the
-                        ' receiver address still holds the previous depot's value, so the finished
-                        ' message goes to that depot before the address is replaced at the next
-                        ' manifest.
-                        If strCurrentDepot <> row.Item("DepotName").ToString Then
-                            If strMessage <> "" Then
-                                strMessage += "</table></body></html>"
-                                ' A missing sender or depot address only raises an error for that
-                                ' depot. The loop continues with the next one.
-                                If strSenderFromEmailAddress = "" Or strReceiverToEmailAddress = "" Then
-                                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, "Could not find a valid email address", MsgBoxStyle.Critical)
-                                Else
-                                    ' In TestingMode every depot's email goes to Email.Receiver
-                                    ' instead of the depot's own address.
-                                    If clsTestingMode.TestingMode Then
-                                        clsMailObject.SendMail("Reject pickups for " & strCurrentDepot & " Depot", strMessage, strSenderFromEmailAddress, clsTestingMode.Email.Receiver, "", "", True)
+                        For Each row As DataRow In dstDataSet.Tables(0).Rows
+                            ' The depot check must run before the manifest check. At this point the
+                            ' receiver address still holds the previous depot's value, so the finished
+                            ' message goes to that depot before the address is replaced at the next
+                            ' manifest.
+                            If strCurrentDepot <> row.Item("DepotName").ToString Then
+                                If strMessage <> "" Then
+                                    strMessage += "</table></body></html>"
+                                    ' A missing sender or depot address only raises an error for that
+                                    ' depot. The loop continues with the next one.
+                                    If strSenderFromEmailAddress = "" Or strReceiverToEmailAddress = "" Then
+                                        typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, "Could not find a valid email address", MsgBoxStyle.Critical)
                                     Else
-                                        clsMailObject.SendMail("Reject pickups for " & strCurrentDepot & " Depot", strMessage, strSenderFromEmailAddress, strReceiverToEmailAddress, "", "", True)
+                                        ' In TestingMode every depot's email goes to Email.Receiver
+                                        ' instead of the depot's own address.
+                                        If clsTestingMode.TestingMode Then
+                                            clsMailObject.SendMail("Reject pickups for " & strCurrentDepot & " Depot", strMessage, strSenderFromEmailAddress, clsTestingMode.Email.Receiver, "", "", True)
+                                        Else
+                                            clsMailObject.SendMail("Reject pickups for " & strCurrentDepot & " Depot", strMessage, strSenderFromEmailAddress, strReceiverToEmailAddress, "", "", True)
+                                        End If
                                     End If
+                                End If
+
+                                strMessage = ""
+                                strCurrentDepot = row.Item("DepotName").ToString
+                            End If
+
+                            ' lngManifestID starts at 0, so the first row always opens a manifest
+                            ' section. The depot's receiver address is taken from each new manifest
+                            ' row.
+                            If lngManifestID <> row.Item("ManifestID") Then
+                                strReceiverToEmailAddress = row.Item("EmailAddress").ToString
+
+                                strMessage += "<html><head></head><body><br><br>"
+
+                                strMessage += "<table style='min-width:500px'>"
+                                strMessage += "<tr><td style='font-weight:bold' colspan='2'>Manifest Details</td></tr>"
+                                strMessage += "<tr><td style='padding: 0px 10px'>Manifest No: </td><td style='padding: 0px 10px'>" & row.Item("ManifestNumber") & "</td></tr>"
+                                strMessage += "<tr><td style='padding: 0px 10px'>Delivery Run: </td><td style='padding: 0px 10px'>" & row.Item("DeliveryRun") & "</td></tr>"
+                                strMessage += "<tr><td style='padding: 0px 10px'>Driver: </td><td style='padding: 0px 10px'>" & row.Item("DriverName") & "</td></tr>"
+                                strMessage += "<tr><td style='padding: 0px 10px'>Vehicle: </td><td style='padding: 0px 10px'>" & row.Item("VehicleType") & "</td></tr>"
+                                strMessage += "<tr><td style='padding: 0px 10px'>Subcontractor: </td><td style='padding: 0px 10px'>" & row.Item("SubContractor") & "</td></tr>"
+                                strMessage += "</table><br>"
+
+                                strMessage += "<table style='min-width:500px'>"
+                                strMessage += "<tr><td style='font-weight:bold' colspan='7'>Consignment Pickups Rejected</td></tr>"
+                                strMessage += "<tr><td style='padding: 0px 10px'>Consignment</td>"
+                                strMessage += "<td style='padding: 0px 10px'>Principal</td>"
+                                strMessage += "<td style='padding: 0px 10px'>Receiver Name</td>"
+                                strMessage += "<td style='padding: 0px 10px'>Receiver Suburb</td>"
+                                strMessage += "<td style='padding: 0px 10px'>Reason</td>"
+                                strMessage += "<td style='padding: 0px 10px'>Notes</td>"
+                                strMessage += "<td style='padding: 0px 10px'>Lines Rejected</td></tr>"
+
+                                lngManifestID = CLng(row.Item("ManifestID"))
+                            End If
+
+                            strMessage += "<tr>"
+                            strMessage += "<td style='padding: 0px 10px'>" & row.Item("ConsignmentNumber") & "</td>"
+                            strMessage += "<td style='padding: 0px 10px'>" & row.Item("DebtorNo") & "</td>"
+                            strMessage += "<td style='padding: 0px 10px'>" & row.Item("ReceiverName") & "</td>"
+                            strMessage += "<td style='padding: 0px 10px'>" & row.Item("ReceiverSuburb") & "</td>"
+                            strMessage += "<td style='padding: 0px 10px'>" & row.Item("RejectReason") & "</td>"
+                            strMessage += "<td style='padding: 0px 10px'>" & row.Item("ReasonNote") & "</td>"
+                            strMessage += "<td style='padding: 0px 10px'>" & row.Item("Lines") & "</td>"
+                            strMessage += "</tr>"
+
+                        Next
+
+                        ' The last depot is never flushed inside the loop, because no later row
+                        ' changes DepotName. It is closed and sent here.
+                        If strMessage <> "" Then
+                            strMessage += "</table></body></html>"
+                            If strSenderFromEmailAddress = "" Or strReceiverToEmailAddress = "" Then
+                                typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, "Could not find a valid email address", MsgBoxStyle.Critical)
+                            Else
+                                If clsTestingMode.TestingMode Then
+                                    clsMailObject.SendMail("Reject pickup for " & strCurrentDepot & " Depot", strMessage, strSenderFromEmailAddress, clsTestingMode.Email.Receiver, "", "", True)
+                                Else
+                                    clsMailObject.SendMail("Reject picked for " & strCurrentDepot & " Depot", strMessage, strSenderFromEmailAddress, strReceiverToEmailAddress, "", "", True)
                                 End If
                             End If
 
-                            strMessage = ""
-                            strCurrentDepot = row.Item("DepotName").ToString
                         End If
 
-                        ' lngManifestID starts at 0, so the first row always opens a manifest
-                        ' section. The depot's receiver address is taken from each new manifest
-                        ' row.
-                        If lngManifestID <> row.Item("ManifestID") Then
-                            strReceiverToEmailAddress = row.Item("EmailAddress").ToString
-
-                            strMessage += "<html><head></head><body><br><br>"
-
-                            strMessage += "<table style='min-width:500px'>"
-                            strMessage += "<tr><td style='font-weight:bold' colspan='2'>Manifest Details</td></tr>"
-                            strMessage += "<tr><td style='padding: 0px 10px'>Manifest No: </td><td style='padding: 0px 10px'>" & row.Item("ManifestNumber") & "</td></tr>"
-                            strMessage += "<tr><td style='padding: 0px 10px'>Delivery Run: </td><td style='padding: 0px 10px'>" & row.Item("DeliveryRun") & "</td></tr>"
-                            strMessage += "<tr><td style='padding: 0px 10px'>Driver: </td><td style='padding: 0px 10px'>" & row.Item("DriverName") & "</td></tr>"
-                            strMessage += "<tr><td style='padding: 0px 10px'>Vehicle: </td><td style='padding: 0px 10px'>" & row.Item("VehicleType") & "</td></tr>"
-                            strMessage += "<tr><td style='padding: 0px 10px'>Subcontractor: </td><td style='padding: 0px 10px'>" & row.Item("SubContractor") & "</td></tr>"
-                            strMessage += "</table><br>"
-
-                            strMessage += "<table style='min-width:500px'>"
-                            strMessage += "<tr><td style='font-weight:bold' colspan='7'>Consignment Pickups Rejected</td></tr>"
-                            strMessage += "<tr><td style='padding: 0px 10px'>Consignment</td>"
-                            strMessage += "<td style='padding: 0px 10px'>Principal</td>"
-                            strMessage += "<td style='padding: 0px 10px'>Receiver Name</td>"
-                            strMessage += "<td style='padding: 0px 10px'>Receiver Suburb</td>"
-                            strMessage += "<td style='padding: 0px 10px'>Reason</td>"
-                            strMessage += "<td style='padding: 0px 10px'>Notes</td>"
-                            strMessage += "<td style='padding: 0px 10px'>Lines Rejected</td></tr>"
-
-                            lngManifestID = CLng(row.Item("ManifestID"))
-                        End If
-
-                        strMessage += "<tr>"
-                        strMessage += "<td style='padding: 0px 10px'>" & row.Item("ConsignmentNumber") & "</td>"
-                        strMessage += "<td style='padding: 0px 10px'>" & row.Item("DebtorNo") & "</td>"
-                        strMessage += "<td style='padding: 0px 10px'>" & row.Item("ReceiverName") & "</td>"
-                        strMessage += "<td style='padding: 0px 10px'>" & row.Item("ReceiverSuburb") & "</td>"
-                        strMessage += "<td style='padding: 0px 10px'>" & row.Item("RejectReason") & "</td>"
-                        strMessage += "<td style='padding: 0px 10px'>" & row.Item("ReasonNote") & "</td>"
-                        strMessage += "<td style='padding: 0px 10px'>" & row.Item("Lines") & "</td>"
-                        strMessage += "</tr>"
-
-                    Next
-
-                    ' The last depot is never flushed inside the loop, because no later row
-                    ' changes DepotName. It is closed and sent here.
-                    If strMessage <> "" Then
-                        strMessage += "</table></body></html>"
-                        If strSenderFromEmailAddress = "" Or strReceiverToEmailAddress = "" Then
-                            typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, "Could not find a valid email address", MsgBoxStyle.Critical)
-                        Else
-                            If clsTestingMode.TestingMode Then
-                                clsMailObject.SendMail("Reject pickup for " & strCurrentDepot & " Depot", strMessage, strSenderFromEmailAddress, clsTestingMode.Email.Receiver, "", "", True)
-                            Else
-                                clsMailObject.SendMail("Reject picked for " & strCurrentDepot & " Depot", strMessage, strSenderFromEmailAddress, strReceiverToEmailAddress, "", "", True)
-                            End If
-                        End If
-
-                    End If
-
-                    ' The mail object exists only on this path, so it is disposed here.
-                    clsMailObject.Dispose()
+                    Finally
+                        ' The mail object exists only on this path, so it is disposed here.
+                        clsMailObject.Dispose()
+                    End Try
 
                 ' No rows means nothing is sent and no error is raised.
                 Case TrueFalseErrorType.Empty
@@ -269,7 +272,7 @@ Partial Public Class clsTMSPOD
             ' Pallets are updated only when the row carries a consignment, whichever of the two
             ' branches above ran.
             If rowCNItem("ConsignmentID") > 0 Then
-                SBSql += "UPDATE TMS_ConsignmentPallet SET PODID =" & CStr(lPODID) & " WHERE ID=" & rowCNItem("ConsignmentID") & vbNewLine
+                SBSql += "UPDATE TMS_ConsignmentPallet SET PODID =" & CStr(lPODID) & " WHERE ConsignmentID=" & rowCNItem("ConsignmentID") & vbNewLine
                 ' These conditions extend the UPDATE on the line above and must follow it
                 ' directly. PODID = 0 keeps a pallet that already has a POD from being
                 ' overwritten.
