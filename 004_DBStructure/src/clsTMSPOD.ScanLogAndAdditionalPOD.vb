@@ -147,6 +147,7 @@ Partial Public Class clsTMSPOD
 
                 sSQL = clsTMSPOD.GetSQL_Insert_POD(cls_POD, typConnection, sParamImageName)
                 ProcessAdditionalPOD = typConnection.dbcConnector.ExecTransaction(sSQL, htImageParameters)
+                If Not ProcessAdditionalPOD Then Exit For
 
                 ' Identity is read straight after the POD insert so it holds that new POD's ID;
                 ' running another insert first would link the wrong POD.
@@ -160,12 +161,13 @@ Partial Public Class clsTMSPOD
                 sSQL = GetSQL_Insert_POD_LINE(cls_POD, CType(poSignReceived("CNItemLineID"), Int64), typConnection)
 
                 ProcessAdditionalPOD = typConnection.dbcConnector.ExecTransaction(sSQL)
-
-                ' Queue rows for this PDAUID are cleared only once the link insert has succeeded.
-                If ProcessAdditionalPOD Then
-                    ProcessAdditionalPOD = DeleteRecordFromPDAUpdateQueueTables(sPDAUID, typConnection)
-                End If
+                If Not ProcessAdditionalPOD Then Exit For
             Next poSignReceived
+
+            ' Queue rows for this PDAUID are cleared only once every item line's inserts have succeeded.
+            If ProcessAdditionalPOD Then
+                ProcessAdditionalPOD = DeleteRecordFromPDAUpdateQueueTables(sPDAUID, typConnection)
+            End If
         Catch ex As Exception
             Call typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
             ProcessAdditionalPOD = False
