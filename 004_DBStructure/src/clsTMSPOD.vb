@@ -171,6 +171,13 @@ Partial Public Class clsTMSPOD
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
             End If
 
+            ' Dispose leaves dbcConnector Nothing, so a connection already closed above is not
+            ' closed again.
+            If typConnection IsNot Nothing AndAlso typConnection.dbcConnector IsNot Nothing Then
+                typConnection.dbcConnector.CloseDatabase()
+                typConnection.Dispose()
+            End If
+
             RaiseEvent ProcessingComplete(Me, New EventArgs)
 
         End Try
@@ -178,6 +185,8 @@ Partial Public Class clsTMSPOD
 
     Public Shared Function ProcessPDADeliveries(ByVal typConnection As IConnectionVars, ByRef lstRepriceConsignments As List(Of Long)) As Boolean
         Dim bReturn As Boolean = False
+        Dim lUserID As Long
+        Dim bInTransaction As Boolean = False
         Try
             Dim sSQL As String = ""
             Dim ds As DataSet
@@ -186,7 +195,7 @@ Partial Public Class clsTMSPOD
             Dim lstManifestIDs As New List(Of Long)
             Dim lstLocalManifestID As New List(Of Long)
             Dim ds2 As DataSet
-            Dim lUserID As Long = typConnection.chlHandler.UserID
+            lUserID = typConnection.chlHandler.UserID
             Dim lGetUserID As Long = 0
             Dim bAutoCompleteManifest As Boolean
 
@@ -249,6 +258,7 @@ Partial Public Class clsTMSPOD
                         If Not bReturn Then
                             Return False
                         End If
+                        bInTransaction = True
                         ' This update changes nothing, but it locks this queue row for the rest of
                         ' the transaction. If it fails, the run ends and later queue rows wait for
                         ' the next run.
@@ -279,6 +289,7 @@ Partial Public Class clsTMSPOD
                         If bReturn Then
                             bReturn = typConnection.dbcConnector.CommitTransaction
                         End If
+                        bInTransaction = False
 
                         ' Reached both when processing fails and when the commit fails, so either
                         ' one rolls back.
@@ -315,13 +326,18 @@ Partial Public Class clsTMSPOD
                         clsTMS_Manifest.CheckForNextJobSMSAfterPickupOrDelivery(iMan, typConnection)
                     Next
             End Select
-            ' Only reached on normal completion. The early Return False paths and the Catch leave
-            ' the user ID as the last queue row set it.
+            ' Only reached on normal completion. The Finally below also restores the user ID on
+            ' the early Return False paths and after the Catch.
             typConnection.chlHandler.UserID = lUserID
         Catch ex As Exception
 
+            If bInTransaction Then
+                typConnection.dbcConnector.RollbackTransaction()
+            End If
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
 
+        Finally
+            typConnection.chlHandler.UserID = lUserID
         End Try
 
         ' After the loop this holds only the last row's result. An empty queue returns True.
