@@ -96,6 +96,7 @@ Public Class clsTMSQAAnswer
                     typTMS_QAAnswer.DriverID = Val(rowTMS_QAAnswer.Item("DriverID").ToString)
                     typTMS_QAAnswer.VehicleTypeID = Val(rowTMS_QAAnswer.Item("VehicleTypeID").ToString)
                     typTMS_QAAnswer.FleetID = Val(rowTMS_QAAnswer.Item("FleetID").ToString)
+                    typTMS_QAAnswer.TripPlanID = Val(rowTMS_QAAnswer.Item("TripPlanID").ToString)
                     typTMS_QAAnswer.ReferenceType = Val(rowTMS_QAAnswer.Item("ReferenceType").ToString)
                     typTMS_QAAnswer.QuestionSetID = Val(rowTMS_QAAnswer.Item("QuestionSetID").ToString)
                     typTMS_QAAnswer.Latitude = Val(rowTMS_QAAnswer.Item("Latitude").ToString)
@@ -199,8 +200,8 @@ Public Class clsTMSQAAnswer
                 sSQL &= " VALUES "
                 sSQL &= " ( "
                 sSQL &= "  " & .ManifestID
-                sSQL &= ", " & .Latitude
-                sSQL &= ", " & .Longitude
+                sSQL &= ", " & Convert.ToString(.Latitude, System.Globalization.CultureInfo.InvariantCulture)
+                sSQL &= ", " & Convert.ToString(.Longitude, System.Globalization.CultureInfo.InvariantCulture)
                 sSQL &= ", " & .DriverID
                 sSQL &= ", " & .UserID
                 sSQL &= ", " & .FleetID
@@ -232,8 +233,8 @@ Public Class clsTMSQAAnswer
                 sSQL = " UPDATE [TMS_QAAnswer] "
                 sSQL &= " SET "
                 sSQL &= "  [ManifestID] = " & .ManifestID
-                sSQL &= ", [Latitude] = " & .Latitude
-                sSQL &= ", [Longitude] = " & .Longitude
+                sSQL &= ", [Latitude] = " & Convert.ToString(.Latitude, System.Globalization.CultureInfo.InvariantCulture)
+                sSQL &= ", [Longitude] = " & Convert.ToString(.Longitude, System.Globalization.CultureInfo.InvariantCulture)
                 sSQL &= ", [DriverID] = " & .DriverID
                 sSQL &= ", [UserID] = " & .UserID
                 sSQL &= ", [FleetID] = " & .FleetID
