@@ -165,7 +165,7 @@ Public Class clsTMSQAAnswerLine
                 strReturn = strReturn & ", " & typConnection.dbcConnector.Str2SQL(.Question)
                 strReturn = strReturn & ", " & .AnswerType
                 strReturn = strReturn & ", " & typConnection.dbcConnector.Str2SQL(.AnswerText)
-                strReturn = strReturn & ", " & .AnswerNumber
+                strReturn = strReturn & ", " & .AnswerNumber.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 strReturn = strReturn & ", " & .DisplayOrder
                 strReturn = strReturn & ", " & .EnteredByID
                 strReturn = strReturn & ", " & typConnection.dbcConnector.Date2SQL(.EnteredDate)
@@ -205,12 +205,12 @@ Public Class clsTMSQAAnswerLine
                 strReturn = strReturn & ", [Question] = " & typConnection.dbcConnector.Str2SQL(.Question)
                 strReturn = strReturn & ", [AnswerType] = " & .AnswerType
                 strReturn = strReturn & ", [AnswerText] = " & typConnection.dbcConnector.Str2SQL(.AnswerText)
-                strReturn = strReturn & ", [AnswerNumber] = " & .AnswerNumber
+                strReturn = strReturn & ", [AnswerNumber] = " & .AnswerNumber.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 strReturn = strReturn & ", [DisplayOrder] = " & .DisplayOrder
-                strReturn = strReturn & ", [EnteredByID] = 0 "
-                strReturn = strReturn & ", [EnteredDate] = NULL "
-                strReturn = strReturn & ", [LastUpdatedByID] = 0 "
-                strReturn = strReturn & ", [LastUpdated] = NULL "
+                strReturn = strReturn & ", [EnteredByID] = " & .EnteredByID
+                strReturn = strReturn & ", [EnteredDate] = " & typConnection.dbcConnector.Date2SQL(.EnteredDate)
+                strReturn = strReturn & ", [LastUpdatedByID] = " & .LastUpdatedByID
+                strReturn = strReturn & ", [LastUpdated] = " & typConnection.dbcConnector.Date2SQL(dtUpdated)
                 strReturn = strReturn & ", [AnswerReferenceID] = " & .AnswerReferenceID
                 strReturn = strReturn & " WHERE "
                 strReturn = strReturn & " [ID] "
