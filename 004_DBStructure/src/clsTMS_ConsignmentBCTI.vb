@@ -251,8 +251,8 @@ Public Class clsTMS_ConsignmentBCTI
                 strSQL &= " ( "
                 strSQL &= "  " & .DebtorID
                 strSQL &= ", " & typConnection.dbcConnector.Str2SQL(.BCTI_Reference)
-                strSQL &= ", " & .BCTI_ProposedAmt
-                strSQL &= ", " & .BCTI_PaymentAmt
+                strSQL &= ", " & .BCTI_ProposedAmt.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strSQL &= ", " & .BCTI_PaymentAmt.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 strSQL &= ", " & typConnection.dbcConnector.Str2SQL(.BCTI_InvoiceNo)
                 strSQL &= ", " & typConnection.dbcConnector.Date2SQL(.BCTI_InvoiceDate)
                 strSQL &= ", " & typConnection.dbcConnector.Date2SQL(.BCTI_FileDate)
@@ -300,8 +300,8 @@ Public Class clsTMS_ConsignmentBCTI
                 strSQL &= " SET "
                 strSQL &= "  [DebtorID] = " & .DebtorID
                 strSQL &= ", [BCTI_Reference] = " & typConnection.dbcConnector.Str2SQL(.BCTI_Reference)
-                strSQL &= ", [BCTI_ProposedAmt] = " & .BCTI_ProposedAmt
-                strSQL &= ", [BCTI_PaymentAmt] = " & .BCTI_PaymentAmt
+                strSQL &= ", [BCTI_ProposedAmt] = " & .BCTI_ProposedAmt.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                strSQL &= ", [BCTI_PaymentAmt] = " & .BCTI_PaymentAmt.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 strSQL &= ", [BCTI_InvoiceNo] = " & typConnection.dbcConnector.Str2SQL(.BCTI_InvoiceNo)
                 strSQL &= ", [BCTI_InvoiceDate] = " & typConnection.dbcConnector.Date2SQL(.BCTI_InvoiceDate)
                 strSQL &= ", [BCTI_FileDate] = " & typConnection.dbcConnector.Date2SQL(.BCTI_FileDate)
