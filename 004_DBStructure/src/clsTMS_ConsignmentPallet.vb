@@ -119,10 +119,10 @@ Public Class clsTMS_ConsignmentPallet
                 sSQL = sSQL & " ( "
                 sSQL = sSQL & "  " & .ConsignmentID
                 sSQL = sSQL & ", " & .PalletCompanyID
-                sSQL = sSQL & ", " & .QtyIn
-                sSQL = sSQL & ", " & .QtyOut
+                sSQL = sSQL & ", " & .QtyIn.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL = sSQL & ", " & .QtyOut.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL = sSQL & ", " & typConnection.dbcConnector.Str2SQL(.PalletTransferNo)
-                sSQL = sSQL & ", " & .QtyExchange
+                sSQL = sSQL & ", " & .QtyExchange.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL = sSQL & " ) "
             End With
         Catch ex As Exception
@@ -152,10 +152,10 @@ Public Class clsTMS_ConsignmentPallet
                 sSQL = sSQL & " SET "
                 sSQL = sSQL & "  [ConsignmentID] = " & .ConsignmentID
                 sSQL = sSQL & ", [PalletCompanyID] = " & .PalletCompanyID
-                sSQL = sSQL & ", [QtyIn] = " & .QtyIn
-                sSQL = sSQL & ", [QtyOut] = " & .QtyOut
+                sSQL = sSQL & ", [QtyIn] = " & .QtyIn.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL = sSQL & ", [QtyOut] = " & .QtyOut.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL = sSQL & ", [PalletTransferNo] = " & typConnection.dbcConnector.Str2SQL(.PalletTransferNo)
-                sSQL = sSQL & ", [QtyExchange] = " & .QtyExchange
+                sSQL = sSQL & ", [QtyExchange] = " & .QtyExchange.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL = sSQL & " WHERE "
                 sSQL = sSQL & " [ID] "
                 sSQL = sSQL & " = "
@@ -331,10 +331,13 @@ Public Class clsTMS_ConsignmentPallet
 
     Public Sub ProcessPDAConsignmentPalletQueue(ByVal typConnection As IConnectionVars)
         Dim bOK As Boolean = False
+        Dim lCurrentUserID As Long = 0
+        Dim bUserStored As Boolean = False
         Try
             Dim sSQL As String = ""
             Dim dtsQ As DataSet
-            Dim lCurrentUserID As Long = typConnection.chlHandler.UserID  ' store current user
+            lCurrentUserID = typConnection.chlHandler.UserID  ' store current user
+            bUserStored = True
             Dim sLastUserID As String = 0
             Dim lConsignmentID As Long = 0
             Dim lPalletCompanyID As Long = 0
@@ -447,9 +450,6 @@ Public Class clsTMS_ConsignmentPallet
                     Next
             End Select
 
-            ' Puts back the user stored at the start, after the loop switched it for each
-            ' entry.
-            typConnection.chlHandler.UserID = CInt(lCurrentUserID)
         Catch ex As Exception
 
             ' Falls back to the Windows Application event log when the normal handler cannot
@@ -475,6 +475,9 @@ Public Class clsTMS_ConsignmentPallet
             End If
 
         Finally
+            ' Puts back the user stored at the start, after the loop switched it for each
+            ' entry.
+            If bUserStored Then typConnection.chlHandler.UserID = CInt(lCurrentUserID)
             ' Raised on every exit, including the early Returns and caught exceptions.
             RaiseEvent ProcessingComplete(Me, New System.EventArgs)
         End Try
