@@ -343,17 +343,19 @@ Public Class clsTMS_Depot
                 sSQL &= SaveTelephoneNumbers(typTMS_Depot, typConnection) & vbNewLine
 
                 'Save tmd_Depot
+                Dim sDepotSQL As String = ""
                 If sysInfo.MultiLingualDisplayOnly = True Or typConnection.chlHandler.Language.DefaultLanguageID = typConnection.chlHandler.Language.CurrentLanguageID Then
                     ' The full update, texts included, runs when only display is multilingual or
                     ' when editing in the default language. Otherwise the base texts are left as
                     ' they are and the translations are written by clsDepot_ML below.
-                    sSQL &= GetSQL_Update_TMS_Depot(typTMS_Depot, typConnection)
+                    sDepotSQL = GetSQL_Update_TMS_Depot(typTMS_Depot, typConnection)
                 Else
-                    sSQL &= GetSQL_Update_TMS_Depot_NonML(typTMS_Depot, typConnection)
+                    sDepotSQL = GetSQL_Update_TMS_Depot_NonML(typTMS_Depot, typConnection)
                 End If
+                sSQL &= sDepotSQL
 
                 'Execute the SQLs
-                bResult = typConnection.dbcConnector.ExecTransaction(sSQL)
+                bResult = sDepotSQL <> "" AndAlso typConnection.dbcConnector.ExecTransaction(sSQL)
             End If
 
             'update the translated record
@@ -398,7 +400,8 @@ Public Class clsTMS_Depot
                 ' e-mail and telephone statements built below can all refer to it within the same
                 ' batch.
                 sSQL = "DECLARE @DepotID as BigInt " & vbNewLine
-                sSQL &= GetSQL_Insert_TMS_Depot(typTMS_Depot, typConnection)
+                Dim sInsertSQL As String = GetSQL_Insert_TMS_Depot(typTMS_Depot, typConnection)
+                sSQL &= sInsertSQL
                 ' This must come straight after the insert and before the e-mail and telephone
                 ' SQL, which are handed "@DepotID" as the reference to the new depot row.
                 sSQL &= "SET @DepotID = @@IDENTITY " & vbNewLine
@@ -406,7 +409,7 @@ Public Class clsTMS_Depot
                 sSQL &= SaveTelephoneNumbers(typTMS_Depot, typConnection) & vbNewLine
 
                 'Execute the SQLs
-                bResult = typConnection.dbcConnector.ExecTransaction(sSQL)
+                bResult = sInsertSQL <> "" AndAlso typConnection.dbcConnector.ExecTransaction(sSQL)
             End If
 
             If bResult Then
