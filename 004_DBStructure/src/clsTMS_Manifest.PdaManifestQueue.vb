@@ -60,7 +60,9 @@ Partial Public Class clsTMS_Manifest
                                 If Not IsDBNull(objDR("ConsignmentDeliveryDate")) Then
                                     dicPreDelivery.Add(objDR("ConsignmentID"), objDR("ConsignmentDeliveryDate"))
                                 Else
-                                    dicPreDelivery.Add(objDR("ConsignmentID"), Now)
+                                    Dim dtNow As Date = Now
+                                    dicPreDelivery.Add(objDR("ConsignmentID"), dtNow)
+                                    objDR("ConsignmentDeliveryDate") = dtNow
                                 End If
                             Else
                                 If Not IsDBNull(objDR("ConsignmentDeliveryDate")) Then
@@ -70,6 +72,7 @@ Partial Public Class clsTMS_Manifest
                                     ' becomes 10 Mar and 11 Mar is left alone.
                                     If Not (CDate(typManifest.EstStartDateTime).Date <= objDR("ConsignmentDeliveryDate") And CDate(typManifest.EstFinishDateTime).Date >= objDR("ConsignmentDeliveryDate")) Then
                                         dicPreDelivery.Add(objDR("ConsignmentID"), CDate(typManifest.EstStartDateTime).Date)
+                                        objDR("ConsignmentDeliveryDate") = CDate(typManifest.EstStartDateTime).Date
                                     End If
                                 Else
                                     dicPreDelivery.Add(objDR("ConsignmentID"), CDate(typManifest.EstStartDateTime).Date)
@@ -385,7 +388,7 @@ Partial Public Class clsTMS_Manifest
                         End If
                     End If
 
-                    If objDR("UpdateType") = e_ManifestQueueAction.OffloadConsFromManifest Then
+                    If bContinue AndAlso objDR("UpdateType") = e_ManifestQueueAction.OffloadConsFromManifest Then
                         'the offloaded email currently is an automatic email so there are times where we do not need to email the consignment audit log
                         If clsClientPreferences.GetClientPrefYesNo("EMAIL_CONSIGNMENT_AUDITLOG", typConnection, YesNoType.No) = YesNoType.Yes Then
                             bContinue = EmailConsignmentAuditLog(objDR.Item("ID"), typConnection)
