@@ -53,6 +53,7 @@ Partial Public Class clsTMS_Manifest
         Dim bIsCurrentDriverExist As Boolean
         Dim typManifestDriver As cls_TMS_ManifestDriver
         Dim sLockUser As String = ""
+        Dim bTxnOpen As Boolean
 
         Try
 
@@ -234,6 +235,7 @@ Partial Public Class clsTMS_Manifest
             ' still True.
             If Not bWithinTxn Then
                 SetManifestToInTransit = typConnection.dbcConnector.BeginTransaction
+                bTxnOpen = SetManifestToInTransit
             Else
                 SetManifestToInTransit = True
             End If
@@ -328,6 +330,7 @@ Partial Public Class clsTMS_Manifest
                     typConnection.dbcConnector.RollbackTransaction()
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 End If
+                bTxnOpen = False
             End If
 
             ' Events and alerts run after the commit and outside the transaction, so a failure in
@@ -354,6 +357,9 @@ Partial Public Class clsTMS_Manifest
             End If
 
         Catch ex As Exception
+            If bTxnOpen Then
+                typConnection.dbcConnector.RollbackTransaction()
+            End If
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
             SetManifestToInTransit = False
         End Try
@@ -396,8 +402,8 @@ Partial Public Class clsTMS_Manifest
                     If typRecordLock.IsDisconnected = 1 Then
                         ' Minutes since the lock holder disconnected, truncated and clamped at 0
                         ' if DisconnectedDate lies in the future. For example, 47.9 minutes gives
-                        ' 47. With AUTO_RELEASE_TIME 30 the lock is released and the fleet counts
-                        ' as unlocked.
+                        ' 47. With AUTO_RELEASE_TIME 30 the lock is released and the other locks
+                        ' are checked again.
                         lMinits = Int(Now.Subtract(typRecordLock.DisconnectedDate).TotalMinutes)
                         If lMinits < 0 Then lMinits = 0
                         lClientPrefMinits = clsClientPreferences.GetClientPrefDefaultID("AUTO_RELEASE_TIME", typConnection)
@@ -406,7 +412,9 @@ Partial Public Class clsTMS_Manifest
                         ' asked whether to override, and with suppressed messages the disconnected
                         ' lock is ignored.
                         If lClientPrefMinits > 0 AndAlso lMinits >= lClientPrefMinits Then
-                            clsRecordLock.UnLockRecord(typRecordLock, typConnection, False)
+                            If clsRecordLock.UnLockRecord(typRecordLock, typConnection, False) Then
+                                Return IsAnyManifestFleetRecordLocked(lManifestID, typConnection, sExistUser)
+                            End If
                             Return False
                         Else
                             If typConnection.chlHandler.SuppressMessages Then
