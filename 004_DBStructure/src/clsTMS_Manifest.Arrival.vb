@@ -115,7 +115,7 @@ Partial Public Class clsTMS_Manifest
                         typConnection.chlHandler.LogError(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.chlHandler.GetMLMessage("frmTMS_Manifest_106", sManifestNo, sOrders))
                     Else
                         typConnection.chlHandler.MLMsg_Handler("frmTMS_Manifest_106", MsgBoxStyle.Exclamation,
-                                            sOrders)
+                                            sManifestNo, sOrders)
                     End If
                     Return False
                 Case LANTAVIA.Enums.TrueFalseErrorType.True
