@@ -156,7 +156,9 @@ Partial Public Class clsTMS_Manifest
                                 ' The removal and its commit share one transaction. On failure it
                                 ' rolls back and logs, and the scan still continues to delivery.
                                 typConnection.dbcConnector.BeginTransaction()
-                                Dim bUpdatePackage = clsTransportPackageLine.RemoveConsignmentLinesFromPackage(ePackageAuditSource.Manifest,
+                                Dim bUpdatePackage As Boolean
+                                Try
+                                    bUpdatePackage = clsTransportPackageLine.RemoveConsignmentLinesFromPackage(ePackageAuditSource.Manifest,
                                                         New List(Of Long) From {outstandingPackageLines(0)("TransportPackageLineID")},
                                                         New List(Of Long) From {outstandingPackageLines(0)("CurrentPlanningID")},
                                                         outstandingPackageLines(0)("LocationReferenceID"),
@@ -165,9 +167,13 @@ Partial Public Class clsTMS_Manifest
                                                 typConnection)
 
 
-                                If bUpdatePackage Then
-                                    bUpdatePackage = typConnection.dbcConnector.CommitTransaction
-                                End If
+                                    If bUpdatePackage Then
+                                        bUpdatePackage = typConnection.dbcConnector.CommitTransaction
+                                    End If
+                                Catch
+                                    typConnection.dbcConnector.RollbackTransaction()
+                                    Throw
+                                End Try
 
                                 If (Not bUpdatePackage) Then
                                     typConnection.dbcConnector.RollbackTransaction()
