@@ -25,9 +25,8 @@ Partial Public Class clsTMS_Manifest
             strSQL &= " FROM TMS_TransportPackageLine "
             strSQL &= " INNER JOIN TMS_Consignment  ON TMS_Consignment.ID = TMS_TransportPackageLine.ConsignmentID "
             strSQL &= " WHERE TMS_TransportPackageLine.TransportPackageID = " & typManifestLine.TransportPackageID
-            ' Rows are already limited to this depot, so the depot check inside the loop holds for
-            ' every row returned.
-            strSQL &= " AND TMS_Consignment.DeliveryDepotID = " & lManifestToDepotID
+            ' Rows cover every consignment on the package, so the depot check inside the loop picks
+            ' the rows for this depot.
 
             Dim dstConsignments As DataSet = typConnection.dbcConnector.GetDataSet(strSQL)
 
@@ -38,7 +37,7 @@ Partial Public Class clsTMS_Manifest
                     Return False
                 Case TrueFalseErrorType.False
                     Dim nAutoForwardStatus As Integer = CInt(dstConsignments.Tables(0).Rows(0).Item("AutoDelivery"))
-                    Dim blnAllConsignmentsAutoForwarded As Boolean = True
+                    Dim blnAllConsignmentsAutoForwarded As Boolean = dstConsignments.Tables(0).Select("DeliveryDepotID = " & lManifestToDepotID).Length > 0
                     'check if all consignments have been autoforwarded
                     For Each drConsignmentRow As DataRow In dstConsignments.Tables(0).Rows
                         ' The flag stays True only when every row is Yes. For example, rows of
@@ -119,13 +118,13 @@ Partial Public Class clsTMS_Manifest
                                                 If blnOK Then
                                                     blnOK = typConnection.dbcConnector.CommitTransaction
                                                 End If
-                                                ' A failure is reported and rolled back, but the
-                                                ' loop carries on and does not change the value
-                                                ' returned.
+                                                ' A failure is reported and rolled back, and the
+                                                ' function returns False.
                                                 If Not blnOK Then
                                                     typConnection.dbcConnector.RollbackTransaction()
                                                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name,
                                                      typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                                                    Return False
                                                 End If
                                             End If
                                         End If
@@ -159,7 +158,7 @@ Partial Public Class clsTMS_Manifest
                     End If
             End Select
 
-            ' An empty result, with no consignment for this depot on the package, also ends here
+            ' An empty result, or a package with no consignment for this depot, also ends here
             ' and returns True with nothing changed.
             Return True
         Catch ex As Exception
@@ -347,6 +346,7 @@ Partial Public Class clsTMS_Manifest
             Dim strSQL As String = ""
             For Each lConsignID As Long In dicConsignments.Keys
                 Dim bMLRevert, bCNRevert, bParentMLRevert As Boolean
+                bMLRevert = False
                 bCNRevert = False
                 bParentMLRevert = False
                 Dim cls_TMS_ManifestLine = clsManifestLine.GetTMS_ManifestLine(CLng(dicConsignments(lConsignID)(0)), typConnection)
@@ -400,6 +400,7 @@ Partial Public Class clsTMS_Manifest
                     End If
                 End If
 
+                strSQL = ""
                 If bParentMLRevert Then
                     ' Planning rows at the destination location are deleted for the removed item
                     ' lines before the manifest is touched.
