@@ -42,11 +42,11 @@ Partial Public Class clsTMS_Manifest
             strSQL &= " (SELECT  " & vbCrLf
             ' An item-level line (CNItemLineID > 0) supplies its item line's figures; any other
             ' line supplies the consignment line's figures.
-            strSQL &= "       SUM(CASE WHEN ManifestLine.CNItemLineID > 0 THEN TMS_CNItemLine.Weight ELSE TMS_ConsignmentLine.Weight END) AS [TotalWeight] " & vbCrLf
-            strSQL &= "     , SUM(CASE WHEN ManifestLine.CNItemLineID > 0 THEN TMS_CNItemLine.Cubic ELSE TMS_ConsignmentLine.Cubic END) AS [TotalCubic] " & vbCrLf
-            strSQL &= "     , SUM(CASE WHEN ManifestLine.CNItemLineID > 0 THEN TMS_CNItemLine.Items ELSE TMS_ConsignmentLine.Items END) AS [TotalItems] " & vbCrLf
-            strSQL &= "     , SUM(CASE WHEN ManifestLine.CNItemLineID > 0 THEN TMS_CNItemLine.Pallets ELSE TMS_ConsignmentLine.Pallets END) AS [TotalPallets] " & vbCrLf
-            strSQL &= "     , SUM(CASE WHEN ManifestLine.CNItemLineID > 0 THEN TMS_CNItemLine.PalletSpaces ELSE TMS_ConsignmentLine.PalletSpaces END) AS [TotalPalletSpaces] " & vbCrLf
+            strSQL &= "       SUM(CASE WHEN ManifestLine_NXT.CNItemLineID > 0 THEN TMS_CNItemLine.Weight ELSE TMS_ConsignmentLine.Weight END) AS [TotalWeight] " & vbCrLf
+            strSQL &= "     , SUM(CASE WHEN ManifestLine_NXT.CNItemLineID > 0 THEN TMS_CNItemLine.Cubic ELSE TMS_ConsignmentLine.Cubic END) AS [TotalCubic] " & vbCrLf
+            strSQL &= "     , SUM(CASE WHEN ManifestLine_NXT.CNItemLineID > 0 THEN TMS_CNItemLine.Items ELSE TMS_ConsignmentLine.Items END) AS [TotalItems] " & vbCrLf
+            strSQL &= "     , SUM(CASE WHEN ManifestLine_NXT.CNItemLineID > 0 THEN TMS_CNItemLine.Pallets ELSE TMS_ConsignmentLine.Pallets END) AS [TotalPallets] " & vbCrLf
+            strSQL &= "     , SUM(CASE WHEN ManifestLine_NXT.CNItemLineID > 0 THEN TMS_CNItemLine.PalletSpaces ELSE TMS_ConsignmentLine.PalletSpaces END) AS [TotalPalletSpaces] " & vbCrLf
             strSQL &= "     , ManifestLine.ManifestFleetID "
             strSQL &= "   FROM " & vbCrLf
             strSQL &= "       [TMS_ManifestLine] AS [ManifestLine] " & vbCrLf
