@@ -98,7 +98,7 @@ Partial Public Class clsTMS_Manifest
                   ", getdate() AS LastMovementDate" & vbNewLine &
                   ", TMS_TransportPackageLine.CNItemLineID " & vbNewLine &
                   ", 1 AS InActualFlag" & vbNewLine &
-                  ", 1 AS OutActualFlag" & vbNewLine &
+                  ", 0 AS OutActualFlag" & vbNewLine &
                   ", 0 AS InProposedFlag" & vbNewLine &
                   ", 0 AS OutProposedFlag " & vbNewLine &
                   " FROM [TMS_ManifestLine] AS [ManifestLine] " & vbNewLine &
