@@ -115,9 +115,9 @@ Partial Public Class clsTMS_Manifest
       End If
 
     Catch ex As Exception
-      ' On failure the returned batch becomes a call to LogCriticalError instead of an empty
-      ' string. Callers that only test for "" will therefore still execute it.
-      strSQL = "EXEC LogCriticalError '" & MethodBase.GetCurrentMethod.Name & "'"
+      ' On failure the returned batch is an empty string, so callers that test for "" execute
+      ' nothing.
+      strSQL = ""
       typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name,
                                            ex, MsgBoxStyle.Critical)
     End Try
