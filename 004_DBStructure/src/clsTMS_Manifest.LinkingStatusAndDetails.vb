@@ -105,7 +105,7 @@ Partial Public Class clsTMS_Manifest
       End If
 
       If Not bUseExternalTxn Then
-        bResult = typConnection.dbcConnector.CommitTransaction()
+        If bResult Then bResult = typConnection.dbcConnector.CommitTransaction()
 
         If Not bResult Then
           typConnection.dbcConnector.RollbackTransaction()
@@ -198,7 +198,7 @@ Partial Public Class clsTMS_Manifest
       End If
 
       If Not bUseExternalTxn Then
-        bResult = typConnection.dbcConnector.CommitTransaction()
+        If bResult Then bResult = typConnection.dbcConnector.CommitTransaction()
 
         If Not bResult Then
           typConnection.dbcConnector.RollbackTransaction()
