@@ -28,7 +28,7 @@ Partial Public Class clsTMS_Manifest
                 Case TrueFalseErrorType.TrueValue
                     ' No Warehouse
                 Case TrueFalseErrorType.FalseValue
-                    GetManifestWarehouse = CLng(dstSet.Tables(0).Rows(0)("ID").ToString)
+                    GetManifestWarehouse = CLng(Val(dstSet.Tables(0).Rows(0)("ID").ToString))
                 Case Else
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
             End Select
@@ -312,6 +312,10 @@ Partial Public Class clsTMS_Manifest
             Dim strSQL As String = ""
             Dim lManifestStatusID As Long = clsParamVar.GetID(typConnection, "MANIFEST_STATUS", -1, ReturnTypes.NumField1, False)
 
+            If typManifest Is Nothing Then
+                typManifest = clsTMS_Manifest.GetTMS_Manifest(lManifestID, typConnection, True)
+            End If
+
             Dim lstManifestFleets As List(Of cls_TMS_ManifestFleet) = clsTMS_ManifestFleet.GetManifestFleets(lManifestID, typConnection)
             strSQL = GetSQL_SetTMS_ManifestStatus(lManifestID, lManifestStatusID, typConnection)
 
@@ -326,12 +330,9 @@ Partial Public Class clsTMS_Manifest
             End If
 
             ' The audit entry is written only after a successful update, and after the commit when
-            ' this call owns the transaction. When typManifest is Nothing it is read here, after
+            ' this call owns the transaction. When typManifest is Nothing it is read above, before
             ' the update has run.
             If CancelManifest Then
-                If typManifest Is Nothing Then
-                    typManifest = clsTMS_Manifest.GetTMS_Manifest(lManifestID, typConnection, True)
-                End If
                 AdManifestStatusChangeToAuditLog(lManifestID, typManifest.ManifestNumber, clsParamVar.GetID(typConnection, "MANIFEST_STATUS", -1, ReturnTypes.NumField1, False), typManifest.StatusID, typConnection, bWithinTxn)
             End If
 
@@ -404,12 +405,16 @@ Partial Public Class clsTMS_Manifest
                 dtvLines.Table.DataSet.Tables.Remove("Table0")
             End If
             dtvLines.Table.DataSet.Tables.Add(dtbConsignLines)
-            ' The clone was taken before this column existed, so "Deleted" is added to each table
-            ' separately to keep their columns matching.
-            dtvLines.Table.Columns.Add(New DataColumn("Deleted", GetType(Integer)))
+            ' The clone may have been taken before this column existed, so "Deleted" is added to
+            ' each table separately to keep their columns matching.
+            If Not dtvLines.Table.Columns.Contains("Deleted") Then
+                dtvLines.Table.Columns.Add(New DataColumn("Deleted", GetType(Integer)))
+            End If
             dtvLines.Table.AcceptChanges()
 
-            dtbConsignLines.Columns.Add(New DataColumn("Deleted", GetType(Integer)))
+            If Not dtbConsignLines.Columns.Contains("Deleted") Then
+                dtbConsignLines.Columns.Add(New DataColumn("Deleted", GetType(Integer)))
+            End If
 
             ' Only lines with CNItemLineID above zero are processed. iStartingRow counts every row
             ' in this filtered view, including rows skipped because they are already flagged
