@@ -87,14 +87,14 @@ Partial Public Class clsTMS_Manifest
                     ' A value is appended only when the list does not already contain it. An empty
                     ' value always counts as contained, so it is never added. For example, "M1"
                     ' followed by "M2" gives "M1, M2".
-                    If Not drvLine("ManifestNumber").ToString.Contains(drvRowView("ManifestNumber").ToString) Then
+                    If Not IsInCommaList(drvLine("ManifestNumber").ToString, drvRowView("ManifestNumber").ToString) Then
                         If drvLine("ManifestNumber").ToString <> "" Then drvLine("ManifestNumber") = drvLine("ManifestNumber").ToString & ", "
                         drvLine("ManifestNumber") &= drvRowView("ManifestNumber").ToString
                     End If
                 End If
                 'Build Current Fleet List
                 If dtvConsLines.Table.Columns.Contains("CurrentFleet") Then
-                    If Not drvLine("CurrentFleet").ToString.Contains(drvRowView("CurrentFleet").ToString) Then
+                    If Not IsInCommaList(drvLine("CurrentFleet").ToString, drvRowView("CurrentFleet").ToString) Then
                         If drvLine("CurrentFleet").ToString <> "" Then drvLine("CurrentFleet") = drvLine("CurrentFleet").ToString & ", "
                         drvLine("CurrentFleet") &= drvRowView("CurrentFleet").ToString
                     End If
@@ -159,14 +159,14 @@ Partial Public Class clsTMS_Manifest
 
                 'Build list of container numbers
                 If dtvConsLines.Table.Columns.Contains("ContainerNo") Then
-                    If Not drvLine("ContainerNo").ToString.Contains(drvRowView("ContainerNo").ToString) Then
+                    If Not IsInCommaList(drvLine("ContainerNo").ToString, drvRowView("ContainerNo").ToString) Then
                         If drvLine("ContainerNo").ToString <> "" Then drvLine("ContainerNo") = drvLine("ContainerNo").ToString & ", "
                         drvLine("ContainerNo") &= drvRowView("ContainerNo").ToString
                     End If
                 End If
                 'Build list of Fleet numbers
                 If dtvConsLines.Table.Columns.Contains("FleetNo") Then
-                    If Not drvLine("FleetNo").ToString.Contains(drvRowView("FleetNo").ToString) Then
+                    If Not IsInCommaList(drvLine("FleetNo").ToString, drvRowView("FleetNo").ToString) Then
                         If drvLine("FleetNo").ToString <> "" Then drvLine("FleetNo") = drvLine("FleetNo").ToString & ", "
                         drvLine("FleetNo") &= drvRowView("FleetNo").ToString
                     End If
@@ -205,6 +205,12 @@ Partial Public Class clsTMS_Manifest
         End Try
 
     End Sub
+
+    ' True when sValue is empty or equals one whole entry of the ", " separated list.
+    Private Shared Function IsInCommaList(ByVal sList As String, ByVal sValue As String) As Boolean
+        If sValue = "" Then Return True
+        Return Array.IndexOf(sList.Split(New String() {", "}, StringSplitOptions.None), sValue) >= 0
+    End Function
 
     Public Shared Sub UpdateConsignmentTotals(ByVal lstParentRows As List(Of DataRow), ByVal dtvItems As DataView, ByVal typConnection As IConnectionVars)
         Dim lConsignmentID As Long
