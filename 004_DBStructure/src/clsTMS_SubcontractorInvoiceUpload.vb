@@ -9,8 +9,8 @@ Public Class clsTMS_SubcontractorInvoiceUpload
 
 
     ''' <summary>
-    ''' This list is shared across calls and not cleared by this class. Every manifest ID added
-    ''' stays for the life of the process and is included in each later UpdateAllManifests.
+    ''' This list is shared across calls and is cleared once the manifest totals are committed.
+    ''' Every manifest ID added stays until then and is included in each later UpdateAllManifests.
     ''' </summary>
     Private Shared _lstManifestsToUpdate As New List(Of Long)
 
@@ -229,7 +229,7 @@ Public Class clsTMS_SubcontractorInvoiceUpload
                 ' This pairs the subcontractor code with the consignment number or reference only.
                 ' The manifest number is not part of this match.
                 For Each lineRow As DataRow In dtCreditorManifestConsignment.Rows
-                    If (Row("SubcontractorCode") = lineRow("Code") And (Row("ConsignmentNo") = lineRow("Consignment_Number") Or Row("ConsignmentNo") = lineRow("Consignment_Reference"))) Then
+                    If (Row("SubcontractorCode").ToString = lineRow("Code").ToString And (Row("ConsignmentNo").ToString = lineRow("Consignment_Number").ToString Or Row("ConsignmentNo").ToString = lineRow("Consignment_Reference").ToString)) Then
                         ManifestFound = True
                     End If
                 Next
@@ -561,14 +561,15 @@ Public Class clsTMS_SubcontractorInvoiceUpload
 
         ' This uses its own connection, outside any transaction held by dbcConnector, so the
         ' procedure call commits on its own.
-        Dim conn As Microsoft.Data.SqlClient.SqlConnection
+        Dim conn As Microsoft.Data.SqlClient.SqlConnection = Nothing
+        Dim command As Microsoft.Data.SqlClient.SqlCommand = Nothing
 
         Try
 
             Sql = CStr(InsertSubcontractorInvoices(typConnection))
 
             conn = CType(typConnection.dbcConnector.GetSqlConnection, Microsoft.Data.SqlClient.SqlConnection)
-            Dim command As New Microsoft.Data.SqlClient.SqlCommand()
+            command = New Microsoft.Data.SqlClient.SqlCommand()
             ' The DataTable is sent as a structured (table-valued) parameter. Its column order
             ' must match the table type expected by the procedure.
             command.Parameters.Add("@SCUI", SqlDbType.Structured).Value = dtSubcontractorInvoices
@@ -580,11 +581,17 @@ Public Class clsTMS_SubcontractorInvoiceUpload
 
             conn.Open()
             command.ExecuteNonQuery()
+            bSuccess = True
             conn.Close()
 
         Catch ex As Exception
 
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+
+        Finally
+
+            If command IsNot Nothing Then command.Dispose()
+            If conn IsNot Nothing Then conn.Close()
 
         End Try
 
@@ -685,9 +692,9 @@ Public Class clsTMS_SubcontractorInvoiceUpload
                 Sql += "  " & typConnection.dbcConnector.Str2SQL(.SubcontractorCode)
                 Sql += ", " & typConnection.dbcConnector.Str2SQL(.InvoiceNo)
                 Sql += ", " & typConnection.dbcConnector.Str2SQL(.ConsignmentNo)
-                ' Charges and the flags are concatenated with the current culture's number format,
-                ' so the SQL needs '.' as the decimal separator.
-                Sql += ", " & .Charges
+                ' Charges is written with the invariant number format, so the SQL always gets '.'
+                ' as the decimal separator. The flags are concatenated as they are.
+                Sql += ", " & .Charges.ToString(Globalization.CultureInfo.InvariantCulture)
                 Sql += ", " & typConnection.dbcConnector.Date2SQL(.UploadDateTime)
                 Sql += ", " & typConnection.dbcConnector.Str2SQL(.ManifestNo)
                 Sql += ", " & .Processed
@@ -731,7 +738,7 @@ Public Class clsTMS_SubcontractorInvoiceUpload
                 Sql += "  [SubcontractorCode] = " & typConnection.dbcConnector.Str2SQL(.SubcontractorCode)
                 Sql += ", [InvoiceNo] = " & typConnection.dbcConnector.Str2SQL(.InvoiceNo)
                 Sql += ", [ConsignmentNo] = " & typConnection.dbcConnector.Str2SQL(.ConsignmentNo)
-                Sql += ", [Charges] = " & .Charges
+                Sql += ", [Charges] = " & .Charges.ToString(Globalization.CultureInfo.InvariantCulture)
                 Sql += ", [UploadDateTime] = " & typConnection.dbcConnector.Date2SQL(.UploadDateTime)
                 Sql += ", [ManifestNo] = " & typConnection.dbcConnector.Str2SQL(.ManifestNo)
                 Sql += ", [Processed] = " & .Processed
@@ -1017,7 +1024,7 @@ Public Class clsTMS_SubcontractorInvoiceUpload
                 If Not bSuccess Then
                     typConnection.dbcConnector.RollbackTransaction()
                 Else
-                    typConnection.dbcConnector.CommitTransaction()
+                    If typConnection.dbcConnector.CommitTransaction() Then _lstManifestsToUpdate.Clear()
                 End If
 
             End If
@@ -1035,9 +1042,8 @@ Public Class clsTMS_SubcontractorInvoiceUpload
         Dim Sql As String
 
         Try
-            ' An empty list returns False, which makes the caller roll back and report failure
-            ' even though nothing was attempted.
-            If lstManifestsToUpdate.Count = 0 Then Return False
+            ' An empty list returns True, since there is no manifest to update.
+            If lstManifestsToUpdate.Count = 0 Then Return True
 
             Sql = ""
             ' SubcontractorCost is overwritten with the sum of all consignment cost records of the
@@ -1148,7 +1154,7 @@ Public Class clsTMS_SubcontractorInvoiceUpload
                                 ' The divisor is the number of rows not ignored. The rule above
                                 ' always keeps at least one row, so it is never zero inside this
                                 ' loop.
-                                clsTMS_ManifestConsignmentCost.InsertTMS_ManifestConsignmentCost(New cls_TMS_ManifestConsignmentCost With {.ConsignmentID = ConsignmentID, .ManifestID = drMancon("ManifestID"), .Cost = CDec(dCharge / dt.Select("Ignore = false").Length), .Override = 1}, typConnection, True)
+                                If bSuccess Then bSuccess = clsTMS_ManifestConsignmentCost.InsertTMS_ManifestConsignmentCost(New cls_TMS_ManifestConsignmentCost With {.ConsignmentID = ConsignmentID, .ManifestID = drMancon("ManifestID"), .Cost = CDec(dCharge / dt.Select("Ignore = false").Length), .Override = 1}, typConnection, True)
                             Else
                                 Dim cmccCost As cls_TMS_ManifestConsignmentCost = clsTMS_ManifestConsignmentCost.GetTMS_ManifestConsignmentCost(drMancon("MCCID"), typConnection)
                                 ' A cost already overridden by an earlier invoice or reversal gets
@@ -1166,7 +1172,7 @@ Public Class clsTMS_SubcontractorInvoiceUpload
 
                                 End If
 
-                                clsTMS_ManifestConsignmentCost.UpdateTMS_ManifestConsignmentCost(cmccCost, typConnection, True)
+                                If bSuccess Then bSuccess = clsTMS_ManifestConsignmentCost.UpdateTMS_ManifestConsignmentCost(cmccCost, typConnection, True)
                             End If
                             'Update the manifest Subcontractor cost with the upload charge as the input value
                             If _lstManifestsToUpdate.Where(Function(f) f = drMancon("ManifestID")).Count = 0 Then
@@ -1193,7 +1199,7 @@ Public Class clsTMS_SubcontractorInvoiceUpload
                 Return False
             Else
                 bSuccess = typConnection.dbcConnector.CommitTransaction()
-                Return True
+                Return bSuccess
             End If
 
 
