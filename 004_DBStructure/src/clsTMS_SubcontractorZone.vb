@@ -129,7 +129,8 @@ Public Class clsTMS_SubcontractorZone
       Select Case typConnection.dbcConnector.DatasetIsEmpty(dstDataset)
         Case TrueFalseErrorType.ErrorOccured
           typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
-          ' Exit Function leaves the result False, so a query error reads as "does not exist".
+          ' A query error reads as "exists", so a code that could not be checked is not saved.
+          IsExistTMS_SubcontractorZone = True
           Exit Function
 
         Case TrueFalseErrorType.True
@@ -689,6 +690,7 @@ Public Class clsTMS_SubcontractorZone
       Select Case typConnection.dbcConnector.DatasetIsEmpty(dst)
         Case LANTAVIA.Enums.TrueFalseErrorType.ErrorOccured
           typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+          sReturn = "Unable to check postcodes against other zones."
         Case LANTAVIA.Enums.TrueFalseErrorType.True
           Return ""
         Case LANTAVIA.Enums.TrueFalseErrorType.False
