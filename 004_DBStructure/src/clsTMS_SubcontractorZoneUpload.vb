@@ -271,10 +271,12 @@ Public Class clsTMS_SubcontractorZoneUpload
                     Return False
                 End If
             Next
-            If bSuccess Then
-                bSuccess = typConnection.dbcConnector.CommitTransaction()
+            bSuccess = typConnection.dbcConnector.CommitTransaction()
+            If Not bSuccess Then
+                typConnection.dbcConnector.RollbackTransaction()
+                typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
             End If
-            Return True
+            Return bSuccess
         Catch ex As Exception
             typConnection.dbcConnector.RollbackTransaction()
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
