@@ -248,6 +248,9 @@ Public Class clsTMS_ThirdPartyInvoice
                     If sLocalFilePathAndName.Trim <> "" Then
                         ''Invoice should be available as a pdf file, attach it to the main container document
                         AddDocToPDF(sLocalFilePathAndName, pPDFDocument, typConnection)
+
+                        ''' And finally, remove the already merged document
+                        RemoveTemporaryFile(sLocalFilePathAndName, typConnection)
                     End If
                 End If
             Next
@@ -313,9 +316,10 @@ Public Class clsTMS_ThirdPartyInvoice
     End Sub
 
     Public Shared Function ReturnCompatiblePdfFromInputStream(ByVal sFilename As String, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars) As MemoryStream
+        Dim iTextReader As iTextSharp.text.pdf.PdfReader = Nothing
         Try
             ''Create the iTextSharp reader
-            Dim iTextReader As New iTextSharp.text.pdf.PdfReader(sFilename)
+            iTextReader = New iTextSharp.text.pdf.PdfReader(sFilename)
 
             ''Define memorystream to hold the converted PDF, the number of pages in the original PDF and the reference to the output
             ''document for each page
@@ -347,12 +351,16 @@ Public Class clsTMS_ThirdPartyInvoice
                 ''Check and apply the rotation property
                 impPgRotation = iTextReader.GetPageRotation(i + 1)
 
-                If impPgRotation = 90 OrElse impPgRotation = 270 Then
-                    ' For pages rotated 90 or 270 degrees, this matrix turns the imported page a
+                If impPgRotation = 90 Then
+                    ' For pages rotated 90 degrees, this matrix turns the imported page a
                     ' quarter turn. It then shifts it up by the rotated height so it lands inside
                     ' the page. For example, an A4 page of 595x842 rotated 90 has a rotated size
                     ' of 842x595, so it is shifted up by 595.
                     cb.AddTemplate(impPg, 0, -1.0F, 1.0F, 0, 0, iTextReader.GetPageSizeWithRotation(i + 1).Height)
+                ElseIf impPgRotation = 270 Then
+                    ' For pages rotated 270 degrees, the quarter turn goes the other way, and the
+                    ' page is shifted right by the rotated width so it lands inside the page.
+                    cb.AddTemplate(impPg, 0, 1.0F, -1.0F, 0, iTextReader.GetPageSizeWithRotation(i + 1).Width, 0)
                 Else
                     cb.AddTemplate(impPg, 1.0F, 0, 0, 1.0F, 0, 0)
                 End If
@@ -370,6 +378,8 @@ Public Class clsTMS_ThirdPartyInvoice
             ' Any failure while rewriting, including a file iTextSharp cannot read, returns
             ' Nothing, and the caller counts the file as incompatible.
             ReturnCompatiblePdfFromInputStream = Nothing
+        Finally
+            If iTextReader IsNot Nothing Then iTextReader.Close()
         End Try
     End Function
 
