@@ -87,10 +87,11 @@ Public Class clsTaskHeader
       sSQL = GetSQL_Insert_TaskHeader(typTaskHeader, typConnection)
       InsertTaskHeader = typConnection.dbcConnector.ExecSQL(sSQL)
       ' The new ID is read straight after the header insert and before the exception batch, which
-      ' needs it for TaskHeaderID. When there are no exceptions, typTaskHeader.ID is left as it
-      ' was.
-      If InsertTaskHeader AndAlso typTaskHeader.TaskExceptions.Count > 0 Then
+      ' needs it for TaskHeaderID. It is read whether or not there are exceptions.
+      If InsertTaskHeader Then
         typTaskHeader.ID = typConnection.dbcConnector.Identity()
+      End If
+      If InsertTaskHeader AndAlso typTaskHeader.TaskExceptions.Count > 0 Then
         ' This result replaces the header's result. A header that was inserted but whose
         ' exceptions failed still returns False.
         InsertTaskHeader = clsTaskException.SaveTaskExceptions(typTaskHeader, typConnection)
