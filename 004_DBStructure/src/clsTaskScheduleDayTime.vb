@@ -153,7 +153,7 @@ Public Class clsTaskScheduleDayTime
         Try
             GetSQL_Delete_TaskScheduleDayTime = " DELETE [TaskScheduleDayTime] "
             GetSQL_Delete_TaskScheduleDayTime &= " WHERE "
-            GetSQL_Delete_TaskScheduleDayTime &= " [TaskScheduleID] = " & typTaskScheduleDayTime.ID
+            GetSQL_Delete_TaskScheduleDayTime &= " [ID] = " & typTaskScheduleDayTime.ID
         Catch ex As Exception
             GetSQL_Delete_TaskScheduleDayTime = "EXEC LogCriticalError '" & System.Reflection.MethodBase.GetCurrentMethod.Name & "'"
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
@@ -400,7 +400,7 @@ Public Class clsTaskScheduleDayTime
                         dtvDataview.RowFilter = ""
                     Case Else
                         strFilter &= " SchedDay = 0 "
-                        strFilter &= " AND DowID = 0 "
+                        strFilter &= " AND DayOfWeek = 0 "
                         strFilter &= " AND DOWCode = '' "
                         strFilter &= " AND TimeFrom = '' "
                         strFilter &= " AND TimeTo = '' "
@@ -643,7 +643,7 @@ Public Class clsTaskScheduleDayTime
                             iDay = .SchedDay
 
                             'Compute the trigger again starting from next month's trigger day
-                            Return GetNextTriggerFromDate(New Date(iYear, iMonth, iDay).AddMonths(1), typDOM, False, typConnection)
+                            Return GetNextTriggerFromDate(New Date(iYear, iMonth, Math.Min(iDay, Date.DaysInMonth(iYear, iMonth))).AddMonths(1), typDOM, False, typConnection)
                         Case Else
                             Throw New Exception("Unmanaged eTaskWeekendType in " & System.Reflection.MethodBase.GetCurrentMethod.Name)
                     End Select
