@@ -89,6 +89,7 @@ Public Class clsTaskScheduleGroups
 
 			For i = 0 To dtsGridTaskScheduleGroups.Tables(0).Rows.Count - 1
 				With dtsGridTaskScheduleGroups.Tables(0).Rows(i)
+					If .RowState = DataRowState.Deleted Then Continue For
 
 					' A row with a typed code but no selected group ID rejects the whole save. A
 					' row with an empty code and an ID of 0 is skipped silently.
@@ -390,7 +391,7 @@ Public Class clsTaskScheduleGroups
 
 		Try
 			' [ID] is the link row's own key, not the task schedule ID.
-			typTaskScheduleGroups = GetTaskScheduleGroups(" WHERE [ID] = " & lTaskScheduleGroupsID, typConnection)
+			typTaskScheduleGroups = GetTaskScheduleGroups(" WHERE [TaskScheduleGroups].[ID] = " & lTaskScheduleGroupsID, typConnection)
 		Catch ex As Exception
 			typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
 		End Try
