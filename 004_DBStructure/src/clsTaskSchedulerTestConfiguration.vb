@@ -353,15 +353,15 @@ Public Class clsTaskSchedulerTestConfiguration
     End Function
 
     Public Shared Function FileCompare(ByVal file1 As String, ByVal file2 As String) As Boolean
+        Dim fs1 As FileStream = Nothing, fs2 As FileStream = Nothing
         Try
             ' Identical path strings count as equal without opening anything, so this returns
             ' True even when the file does not exist.
             If file1 = file2 Then
                 Return True
             End If
-            Dim fs1, fs2 As FileStream
-            fs1 = New FileStream(file1, FileMode.Open)
-            fs2 = New FileStream(file2, FileMode.Open)
+            fs1 = New FileStream(file1, FileMode.Open, FileAccess.Read)
+            fs2 = New FileStream(file2, FileMode.Open, FileAccess.Read)
 
             ' Different lengths can never match, so this skips the byte loop. It also means
             ' both streams reach end of file together in the loop below.
@@ -391,6 +391,9 @@ Public Class clsTaskSchedulerTestConfiguration
             ' "different" rather than raising, so a test cannot tell an I/O error from a
             ' content mismatch.
             Return False
+        Finally
+            If fs1 IsNot Nothing Then fs1.Close()
+            If fs2 IsNot Nothing Then fs2.Close()
         End Try
     End Function
 End Class
