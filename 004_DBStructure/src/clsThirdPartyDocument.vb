@@ -89,10 +89,11 @@ Public Class clsThirdPartyDocument
                 End If
             End If
         Catch ex As Exception
-            ' This rollback runs whatever bWithinTransaction says. Unlike the insert path, bResult
-            ' is not reset here, so an exception thrown after a successful step leaves it True.
-            typConnection.dbcConnector.RollbackTransaction()
+            ' As in the insert path, bResult is reset here, so an exception thrown after a
+            ' successful step returns False.
+            If Not bWithinTransaction Then typConnection.dbcConnector.RollbackTransaction()
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            bResult = False
         End Try
         Return bResult
     End Function
@@ -132,7 +133,7 @@ Public Class clsThirdPartyDocument
                 End If
             End If
         Catch ex As Exception
-            typConnection.dbcConnector.RollbackTransaction()
+            If Not bWithinTransaction Then typConnection.dbcConnector.RollbackTransaction()
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
             ' Reset needed because bResult may already be True from ExecTransaction when
             ' SaveThirdPartyDocumentLines or CommitTransaction throws.
@@ -209,11 +210,11 @@ Public Class clsThirdPartyDocument
                 sSQL = sSQL & ", " & .CreatePDF
                 sSQL = sSQL & ", " & .LinkedToDocReference
                 sSQL = sSQL & ", " & typConnection.dbcConnector.Str2SQL(.Currency)
-                sSQL = sSQL & ", " & .DiscountPercent
-                sSQL = sSQL & ", " & .DiscountTotal
-                sSQL = sSQL & ", " & .SubTotal
-                sSQL = sSQL & ", " & .TaxTotal
-                sSQL = sSQL & ", " & .TotalAmount
+                sSQL = sSQL & ", " & .DiscountPercent.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL = sSQL & ", " & .DiscountTotal.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL = sSQL & ", " & .SubTotal.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL = sSQL & ", " & .TaxTotal.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL = sSQL & ", " & .TotalAmount.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL = sSQL & ", " & .Active
                 ' LastUpdated always takes the server's getdate(), never the object's value.
                 ' DateCreated is taken from the object.
@@ -267,11 +268,11 @@ Public Class clsThirdPartyDocument
                 sSQL = sSQL & ", [CreatePDF] = " & .CreatePDF
                 sSQL = sSQL & ", [LinkedToDocReference] = " & .LinkedToDocReference
                 sSQL = sSQL & ", [Currency] = " & typConnection.dbcConnector.Str2SQL(.Currency)
-                sSQL = sSQL & ", [DiscountPercent] = " & .DiscountPercent
-                sSQL = sSQL & ", [DiscountTotal] = " & .DiscountTotal
-                sSQL = sSQL & ", [SubTotal] = " & .SubTotal
-                sSQL = sSQL & ", [TaxTotal] = " & .TaxTotal
-                sSQL = sSQL & ", [TotalAmount] = " & .TotalAmount
+                sSQL = sSQL & ", [DiscountPercent] = " & .DiscountPercent.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL = sSQL & ", [DiscountTotal] = " & .DiscountTotal.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL = sSQL & ", [SubTotal] = " & .SubTotal.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL = sSQL & ", [TaxTotal] = " & .TaxTotal.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL = sSQL & ", [TotalAmount] = " & .TotalAmount.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL = sSQL & ", [Active] = " & .Active
                 sSQL = sSQL & ", [LastUpdated] = getdate() "
                 ' DateCreated is rewritten from the object on every update, so the object must
@@ -421,8 +422,11 @@ Public Class clsThirdPartyDocument
             clsReports.Criteria("ID") = typThirdPartyDocument.ID
             clsReports.ReportDestination = enumLANTAVIAFormsOutputDestination.PdfFile
             clsReports.ReportFilename = sPathAndFileName
-            clsReports.Print() 'Print
-            clsReports.Dispose()
+            Try
+                clsReports.Print() 'Print
+            Finally
+                clsReports.Dispose()
+            End Try
 
             'Ensure that they have been created.
             If Not File.Exists(sPathAndFileName) Then
