@@ -113,14 +113,14 @@ Public Class clsThirdPartyDocumentLine
                 GetSQL_Insert_ThirdPartyDocumentLine = GetSQL_Insert_ThirdPartyDocumentLine & ", " & typConnection.dbcConnector.Str2SQL(.ProductNumber)
                 GetSQL_Insert_ThirdPartyDocumentLine = GetSQL_Insert_ThirdPartyDocumentLine & ", " & typConnection.dbcConnector.Str2SQL(.ProductDescription)
                 GetSQL_Insert_ThirdPartyDocumentLine = GetSQL_Insert_ThirdPartyDocumentLine & ", " & typConnection.dbcConnector.Str2SQL(.ProductWarehouse)
-                GetSQL_Insert_ThirdPartyDocumentLine = GetSQL_Insert_ThirdPartyDocumentLine & ", " & .Quantity
+                GetSQL_Insert_ThirdPartyDocumentLine = GetSQL_Insert_ThirdPartyDocumentLine & ", " & .Quantity.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 GetSQL_Insert_ThirdPartyDocumentLine = GetSQL_Insert_ThirdPartyDocumentLine & ", " & typConnection.dbcConnector.Str2SQL(.UnitOfMeasure)
-                GetSQL_Insert_ThirdPartyDocumentLine = GetSQL_Insert_ThirdPartyDocumentLine & ", " & .UnitPrice
+                GetSQL_Insert_ThirdPartyDocumentLine = GetSQL_Insert_ThirdPartyDocumentLine & ", " & .UnitPrice.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 GetSQL_Insert_ThirdPartyDocumentLine = GetSQL_Insert_ThirdPartyDocumentLine & ", " & typConnection.dbcConnector.Str2SQL(.PriceUOM)
-                GetSQL_Insert_ThirdPartyDocumentLine = GetSQL_Insert_ThirdPartyDocumentLine & ", " & .DiscountPercent
-                GetSQL_Insert_ThirdPartyDocumentLine = GetSQL_Insert_ThirdPartyDocumentLine & ", " & .SubTotal
-                GetSQL_Insert_ThirdPartyDocumentLine = GetSQL_Insert_ThirdPartyDocumentLine & ", " & .TaxTotal
-                GetSQL_Insert_ThirdPartyDocumentLine = GetSQL_Insert_ThirdPartyDocumentLine & ", " & .TotalAmount
+                GetSQL_Insert_ThirdPartyDocumentLine = GetSQL_Insert_ThirdPartyDocumentLine & ", " & .DiscountPercent.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                GetSQL_Insert_ThirdPartyDocumentLine = GetSQL_Insert_ThirdPartyDocumentLine & ", " & .SubTotal.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                GetSQL_Insert_ThirdPartyDocumentLine = GetSQL_Insert_ThirdPartyDocumentLine & ", " & .TaxTotal.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                GetSQL_Insert_ThirdPartyDocumentLine = GetSQL_Insert_ThirdPartyDocumentLine & ", " & .TotalAmount.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 GetSQL_Insert_ThirdPartyDocumentLine = GetSQL_Insert_ThirdPartyDocumentLine & " ) "
             End With
         Catch ex As Exception
@@ -144,14 +144,14 @@ Public Class clsThirdPartyDocumentLine
                 GetSQL_Update_ThirdPartyDocumentLine = GetSQL_Update_ThirdPartyDocumentLine & ", [ProductNumber] = " & typConnection.dbcConnector.Str2SQL(.ProductNumber)
                 GetSQL_Update_ThirdPartyDocumentLine = GetSQL_Update_ThirdPartyDocumentLine & ", [ProductDescription] = " & typConnection.dbcConnector.Str2SQL(.ProductDescription)
                 GetSQL_Update_ThirdPartyDocumentLine = GetSQL_Update_ThirdPartyDocumentLine & ", [ProductWarehouse] = " & typConnection.dbcConnector.Str2SQL(.ProductWarehouse)
-                GetSQL_Update_ThirdPartyDocumentLine = GetSQL_Update_ThirdPartyDocumentLine & ", [Quantity] = " & .Quantity
+                GetSQL_Update_ThirdPartyDocumentLine = GetSQL_Update_ThirdPartyDocumentLine & ", [Quantity] = " & .Quantity.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 GetSQL_Update_ThirdPartyDocumentLine = GetSQL_Update_ThirdPartyDocumentLine & ", [UnitOfMeasure] = " & typConnection.dbcConnector.Str2SQL(.UnitOfMeasure)
-                GetSQL_Update_ThirdPartyDocumentLine = GetSQL_Update_ThirdPartyDocumentLine & ", [UnitPrice] = " & .UnitPrice
+                GetSQL_Update_ThirdPartyDocumentLine = GetSQL_Update_ThirdPartyDocumentLine & ", [UnitPrice] = " & .UnitPrice.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 GetSQL_Update_ThirdPartyDocumentLine = GetSQL_Update_ThirdPartyDocumentLine & ", [PriceUOM] = " & typConnection.dbcConnector.Str2SQL(.PriceUOM)
-                GetSQL_Update_ThirdPartyDocumentLine = GetSQL_Update_ThirdPartyDocumentLine & ", [DiscountPercent] = " & .DiscountPercent
-                GetSQL_Update_ThirdPartyDocumentLine = GetSQL_Update_ThirdPartyDocumentLine & ", [SubTotal] = " & .SubTotal
-                GetSQL_Update_ThirdPartyDocumentLine = GetSQL_Update_ThirdPartyDocumentLine & ", [TaxTotal] = " & .TaxTotal
-                GetSQL_Update_ThirdPartyDocumentLine = GetSQL_Update_ThirdPartyDocumentLine & ", [TotalAmount] = " & .TotalAmount
+                GetSQL_Update_ThirdPartyDocumentLine = GetSQL_Update_ThirdPartyDocumentLine & ", [DiscountPercent] = " & .DiscountPercent.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                GetSQL_Update_ThirdPartyDocumentLine = GetSQL_Update_ThirdPartyDocumentLine & ", [SubTotal] = " & .SubTotal.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                GetSQL_Update_ThirdPartyDocumentLine = GetSQL_Update_ThirdPartyDocumentLine & ", [TaxTotal] = " & .TaxTotal.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                GetSQL_Update_ThirdPartyDocumentLine = GetSQL_Update_ThirdPartyDocumentLine & ", [TotalAmount] = " & .TotalAmount.ToString(System.Globalization.CultureInfo.InvariantCulture)
 
                 GetSQL_Update_ThirdPartyDocumentLine = GetSQL_Update_ThirdPartyDocumentLine & " WHERE "
                 GetSQL_Update_ThirdPartyDocumentLine = GetSQL_Update_ThirdPartyDocumentLine & " [ID] "
@@ -295,9 +295,15 @@ Public Class clsThirdPartyDocumentLine
                 If typThirdPartyDocumentLine.ID > 0 Then
                     sSQL = GetSQL_Update_ThirdPartyDocumentLine(typThirdPartyDocument.ThirdPartyDocumentLines.Item(i), typConnection) & vbCrLf & vbCrLf
                     bResult = typConnection.dbcConnector.ExecTransaction(sSQL)
+                    If bResult = False Then
+                        Return False
+                    End If
                 Else
                     sSQL = GetSQL_Insert_ThirdPartyDocumentLine(typThirdPartyDocument.ThirdPartyDocumentLines.Item(i), typConnection) & vbCrLf & vbCrLf
                     bResult = typConnection.dbcConnector.ExecTransaction(sSQL)
+                    If bResult = False Then
+                        Return False
+                    End If
                     ' The new identity is written back onto the line, so saving the same document
                     ' again updates this row instead of inserting a second copy.
                     typThirdPartyDocumentLine.ID = typConnection.dbcConnector.Identity()
