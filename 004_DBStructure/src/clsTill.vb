@@ -117,7 +117,7 @@ Public Class clsTill
                 sSQL = sSQL & ", " & .BankAccountID
                 sSQL = sSQL & ", " & .PrinterID
                 sSQL = sSQL & ", " & .CashDrawerID
-                sSQL = sSQL & ", " & .CashBalance
+                sSQL = sSQL & ", " & .CashBalance.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL = sSQL & ", " & .CutPaperID
                 sSQL = sSQL & ", " & .UserID
                 ' LastUpdated takes the database server's clock, while Created takes the value
@@ -285,7 +285,7 @@ Public Class clsTill
 
             sSQL = " UPDATE [Till] "
             sSQL = sSQL & " SET "
-            sSQL = sSQL & "  [CashBalance] = [CashBalance] + " & decAmount
+            sSQL = sSQL & "  [CashBalance] = [CashBalance] + " & decAmount.ToString(System.Globalization.CultureInfo.InvariantCulture)
             sSQL = sSQL & " WHERE [ID] = " & lTillID
 
             ' With bWithinTxn True the caller owns the transaction. This method then neither
