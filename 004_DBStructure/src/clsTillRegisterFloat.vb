@@ -163,9 +163,8 @@ Public Class clsTillRegisterFloat
 				GetSQL_Insert_TillRegisterFloat &= ", " & "getdate() "
 				GetSQL_Insert_TillRegisterFloat &= ", " & CStr(.UpdatedBy)
 				GetSQL_Insert_TillRegisterFloat &= ", " & CStr(.ApprovedBy)
-				GetSQL_Insert_TillRegisterFloat &= ", " & CStr(.Amount)
-				' Only Reference goes through Str2SQL. The numeric fields are put into the
-				' text as they are.
+				GetSQL_Insert_TillRegisterFloat &= ", " & .Amount.ToString(System.Globalization.CultureInfo.InvariantCulture)
+				' Only Reference goes through Str2SQL; Amount is written in the invariant culture.
 				GetSQL_Insert_TillRegisterFloat &= ", " & typConnection.dbcConnector.Str2SQL(.Reference)
 				GetSQL_Insert_TillRegisterFloat &= " ) "
 			End With
@@ -196,7 +195,7 @@ Public Class clsTillRegisterFloat
 				GetSQL_Update_TillRegisterFloat &= ", [LastUpdated] = getdate() "
 				GetSQL_Update_TillRegisterFloat &= ", [UpdatedBy] = " & CStr(.UpdatedBy)
 				GetSQL_Update_TillRegisterFloat &= ", [ApprovedBy] = " & CStr(.ApprovedBy)
-				GetSQL_Update_TillRegisterFloat &= ", [Amount] = " & CStr(.Amount)
+				GetSQL_Update_TillRegisterFloat &= ", [Amount] = " & .Amount.ToString(System.Globalization.CultureInfo.InvariantCulture)
 				GetSQL_Update_TillRegisterFloat &= ", [Reference] = " & typConnection.dbcConnector.Str2SQL(.Reference)
 				GetSQL_Update_TillRegisterFloat &= " WHERE "
 				GetSQL_Update_TillRegisterFloat &= " [ID] "
@@ -296,6 +295,7 @@ Public Class clsTillRegisterFloat
 
 		Catch ex As Exception
 			typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+			Return New cls_TillRegisterFloat
 		End Try
 
 	End Function
