@@ -116,9 +116,9 @@ Public Class clsTimeCard
 				sSQLStr &= ", " & .EmployeeID
 				sSQLStr &= ", " & .WorkCentreID
 				sSQLStr &= ", " & typConnection.dbcConnector.Date2SQL(.TimeCardDate)
-				sSQLStr &= ", " & .NormalHours
-				sSQLStr &= ", " & .TimeHalfHours
-				sSQLStr &= ", " & .DoubleHours
+				sSQLStr &= ", " & .NormalHours.ToString(System.Globalization.CultureInfo.InvariantCulture)
+				sSQLStr &= ", " & .TimeHalfHours.ToString(System.Globalization.CultureInfo.InvariantCulture)
+				sSQLStr &= ", " & .DoubleHours.ToString(System.Globalization.CultureInfo.InvariantCulture)
 				sSQLStr &= ", " & .UpdatedFlag
 				sSQLStr &= ", " & .BatchCardID
 				sSQLStr &= ", " & .ShiftID
@@ -163,9 +163,9 @@ Public Class clsTimeCard
 				sSQLStr &= ", [EmployeeID] = " & .EmployeeID
 				sSQLStr &= ", [WorkCentreID] = " & .WorkCentreID
 				sSQLStr &= ", [TimeCardDate] = " & typConnection.dbcConnector.Date2SQL(.TimeCardDate)
-				sSQLStr &= ", [NormalHours] = " & .NormalHours
-				sSQLStr &= ", [TimeHalfHours] = " & .TimeHalfHours
-				sSQLStr &= ", [DoubleHours] = " & .DoubleHours
+				sSQLStr &= ", [NormalHours] = " & .NormalHours.ToString(System.Globalization.CultureInfo.InvariantCulture)
+				sSQLStr &= ", [TimeHalfHours] = " & .TimeHalfHours.ToString(System.Globalization.CultureInfo.InvariantCulture)
+				sSQLStr &= ", [DoubleHours] = " & .DoubleHours.ToString(System.Globalization.CultureInfo.InvariantCulture)
 				sSQLStr &= ", [UpdatedFlag] = " & .UpdatedFlag
 				sSQLStr &= ", [BatchCardID] = " & .BatchCardID
 				sSQLStr &= ", [ShiftID] = " & .ShiftID
@@ -775,8 +775,8 @@ Public Class clsTimeCard
 					For Each typCompletion In decTotalBatchCardQty
 						Dim decPercentage As Decimal
 						' Each batch's share is a percentage. For example, durations of 30 and 90
-						' give 25 and 75. A zero total gives every batch 100.
-						If decTotalQty = 0 Then decPercentage = 100.0 Else decPercentage = Convert.ToDouble(typCompletion.Value / decTotalQty) * 100
+						' give 25 and 75. A zero total splits the shift equally between batches.
+						If decTotalQty = 0 Then decPercentage = 100.0 / decTotalBatchCardQty.Count Else decPercentage = Convert.ToDouble(typCompletion.Value / decTotalQty) * 100
 						decPercentageQty.Add(typCompletion.Key, decPercentage)
 					Next
 
@@ -1020,12 +1020,10 @@ Public Class clsTimeCard
 					' only be estimated from UnitsPerHour, in minutes. A missing or zero rate adds
 					' nothing.
 					If decLastCompletedQty = 0 Then
-						If IsDBNull(drvCompletion("UnitsPerHour")) Then
-							decCurrentOtherCompletionsSloshQty = 0
-						ElseIf drvCompletion("UnitsPerHour") = 0 Then
+						If decUnitsPerHour = 0 Then
 							decCurrentOtherCompletionsSloshQty = 0
 						Else
-							decCurrentOtherCompletionsSloshQty = (drvCompletion("CompletedQty") / drvCompletion("UnitsPerHour")) * 60
+							decCurrentOtherCompletionsSloshQty = (decTimeDependentQty / decUnitsPerHour) * 60
 						End If
 						decBatchCardDurations(lLastBatchCardID) += decCurrentOtherCompletionsSloshQty
 					Else
@@ -1060,7 +1058,7 @@ Public Class clsTimeCard
 
 				dtLastCompletion = CDate(drvCompletion("CompletionDate"))
 				lLastBatchCardID = CLng(drvCompletion("BatchCardID"))
-				' Kept for the final batch, whose closing estimate runs after the loop.
+				' Kept for this batch's closing estimate, including the final batch after the loop.
 				decUnitsPerHour = gcmlFunction.GetValue(drvCompletion("UnitsPerHour").ToString, 6)
 
 				bOnFirstRow = False
@@ -1292,6 +1290,7 @@ Public Class clsTimeCard
 				' Passing True once this method has opened the transaction stops each card from
 				' committing on its own.
 				SaveMFG_TimeCards = SaveMFG_TimeCard(typTimeCard, typConnection, bIsWithinTxn Or bOCalledTxn)
+				If Not SaveMFG_TimeCards Then Exit For
 			Next
 
 			'**end transaction**
