@@ -74,6 +74,7 @@ Public Class clsTransportCosting_GeneralFreight
         Dim typPricingVariables_MinimumCost As clsNewPricingCodeVariables
         Dim bIsFixedRateCostCalculation As Boolean = False
         Dim bIsQuantityRateCostCalculation As Boolean = False
+        Dim bDeliverySaveFailed As Boolean = False
 
         Dim listAlreadyProcessedConsignment As New List(Of Long)
 
@@ -344,6 +345,7 @@ Public Class clsTransportCosting_GeneralFreight
                     If SaveCostingResult(typCurrConsignemnt, _decContractorDeliveryCost, CostDetail.Subcontractor, SaveCostsPerConsignment, _typConnection,
                                          typNewCost) <> TrueFalseErrorType.Found Then
                         CalculateCarrierCost = -1
+                        bDeliverySaveFailed = True
                     End If
 
                     ' Add the newly created cost record to the object model (if passed in)
@@ -358,6 +360,8 @@ Public Class clsTransportCosting_GeneralFreight
                 End If
 
             Next typCurrConsignemnt
+
+            If bDeliverySaveFailed Then CalculateCarrierCost = -1
 
             ' Onforwarding runs after all delivery costs are saved, with the same inputs. Only its
             ' -1 changes this result; a Found there does not make a not-found delivery Found.
@@ -385,6 +389,7 @@ Public Class clsTransportCosting_GeneralFreight
         Dim typPricingVariables_Contractor As clsNewPricingCodeVariables
         Dim typPricingVariables_Minimum As clsNewPricingCodeVariables
         Dim listAlreadyProcessedConsignment As New List(Of Long)
+        Dim bOnforwardingSaveFailed As Boolean = False
         CalculateOnforwardingCost = 0
 
         Try
@@ -528,6 +533,7 @@ Public Class clsTransportCosting_GeneralFreight
                     If SaveCostingResult(typCurrConsignemnt, decContractorFreightCost, CostDetail.OnForwarding, SaveCostsPerConsignment, _typConnection,
                                              typNewCost) <> TrueFalseErrorType.Found Then
                         CalculateOnforwardingCost = -1
+                        bOnforwardingSaveFailed = True
                     End If
 
                     ' Add the newly created cost record to the object model (if passed in)
@@ -540,6 +546,8 @@ Public Class clsTransportCosting_GeneralFreight
                 End If
             Next typCurrConsignemnt
 
+            If bOnforwardingSaveFailed Then CalculateOnforwardingCost = -1
+
         Catch ex As Exception
             _typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
             CalculateOnforwardingCost = -1
@@ -549,8 +557,8 @@ Public Class clsTransportCosting_GeneralFreight
 
     ''' <summary>
     ''' Loads every consignment on a manifest together with its lines. Returns an empty list when
-    ''' the manifest has none or the query fails. An exception partway through returns the
-    ''' consignments read so far.
+    ''' the manifest has none or the query fails. An exception partway through also returns an
+    ''' empty list.
     ''' </summary>
     Private Function LoadConsignmentsForManifest(lManifestID As Long) As List(Of cls_TMS_Consignment)
         Dim listConsignments As New List(Of cls_TMS_Consignment)
@@ -576,6 +584,7 @@ Public Class clsTransportCosting_GeneralFreight
             End If
         Catch ex As Exception
             _typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            listConsignments.Clear()
         End Try
 
 
