@@ -109,9 +109,7 @@ Public Class clsTransportPackage
 
           
         Catch ex As Exception
-            ' This rolls back even when bWithinTxn is True, so an exception here also ends the
-            ' caller's transaction. The caller then receives False.
-            typConnection.dbcConnector.RollbackTransaction()
+            If bWithinTxn = False Then typConnection.dbcConnector.RollbackTransaction()
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
 
         End Try
@@ -306,7 +304,7 @@ Public Class clsTransportPackage
             strSQL.AppendLine(", DeliverAsPackage = " & ynDeliverAsPackage)
             strSQL.AppendLine(" WHERE ID = " & typPackage.ID)
 
-            Return typConnection.dbcConnector.ExecSQL(strSQL.ToString)
+            Return typConnection.dbcConnector.ExecTransaction(strSQL.ToString)
 
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
@@ -354,7 +352,7 @@ Public Class clsTransportPackage
             End If
 
         Catch ex As Exception
-            typConnection.dbcConnector.RollbackTransaction()
+            If bWithinTxn = False Then typConnection.dbcConnector.RollbackTransaction()
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
 
         End Try
@@ -1466,9 +1464,13 @@ Public Class clsTransportPackage
                                 'adding the Last Consignlines
                                 DictConsignmentLines.Add(LastId, lstManifestLine)
 
-                                ' bSuccess from this call is replaced by the package save at the
-                                ' end, before the commit check.
+                                ' A failed removal rolls back the whole request and returns False.
                                 bSuccess = clsTMS_Manifest.RemoveConsignmentsFromCompletedManifest(DictConsignmentLines, typConnection, typTRKParams, True)
+                                If bSuccess = False Then
+                                    typConnection.dbcConnector.RollbackTransaction()
+                                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                                    Return False
+                                End If
 
 
                             End If
@@ -1523,11 +1525,16 @@ Public Class clsTransportPackage
                                                 If bAlreadyAtDepot Then
 
                                                     'Remove existing consignments to create a new package.
-                                                    clsTransportPackageLine.RemoveConsignmentLinesFromPackage(ePackageAuditSource.EziLogisticNG, _
+                                                    bSuccess = clsTransportPackageLine.RemoveConsignmentLinesFromPackage(ePackageAuditSource.EziLogisticNG, _
                                                                                                       New List(Of Long) From {.item("TransportPackageLineID")} _
                                                                                                       , New List(Of Long) From {.item("CurrentPlanningID")} _
                                                                                                       , dtMultiItemsManifestLine(0)("LocationReferenceID") _
                                                                                                       , dtMultiItemsManifestLine(0)("ManifestType"), CType(GetTMS_TransportPackage(.Item("TransportPackageID"), typConnection), cls_TMS_TransportPackage), typConnection)
+                                                    If bSuccess = False Then
+                                                        typConnection.dbcConnector.RollbackTransaction()
+                                                        typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                                                        Return False
+                                                    End If
 
                                                 End If
                                                 'Add or update ManifestLine with differrent dept.
@@ -1786,7 +1793,7 @@ Public Class clsTransportPackage
                 strSQL.AppendLine("END ")
             End If
 
-            Return typConnection.dbcConnector.ExecSQL(strSQL.ToString)
+            Return typConnection.dbcConnector.ExecTransaction(strSQL.ToString)
 
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
