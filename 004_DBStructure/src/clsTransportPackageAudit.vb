@@ -440,7 +440,7 @@ Public Class clsTransportPackageAudit
     Public Shared Sub ProcessSplitRecords(ByVal dtvLines As DataView, ByVal sRelationName As String, ByVal typConnection As IConnectionVars)
         Try
             'Set up the local header and items rowsets.
-            dtvLines.Table.Columns.Add(New DataColumn("HeaderID", GetType(Long)))
+            If Not dtvLines.Table.Columns.Contains("HeaderID") Then dtvLines.Table.Columns.Add(New DataColumn("HeaderID", GetType(Long)))
             Dim dtbSections As DataTable = dtvLines.Table.Clone
             dtbSections.TableName = "grdTransportPackageAuditItems"
             ' The relation is removed before the table because a DataSet will not drop a table
@@ -453,9 +453,9 @@ Public Class clsTransportPackageAudit
                 dtvLines.Table.DataSet.Tables.RemoveAt(1)
             End If
             dtvLines.Table.DataSet.Tables.Add(dtbSections)
-            dtvLines.Table.Columns.Add(New DataColumn("Deleted", GetType(Integer)))
+            If Not dtvLines.Table.Columns.Contains("Deleted") Then dtvLines.Table.Columns.Add(New DataColumn("Deleted", GetType(Integer)))
             dtvLines.Table.AcceptChanges()
-            dtbSections.Columns.Add(New DataColumn("Deleted", GetType(Integer)))
+            If Not dtbSections.Columns.Contains("Deleted") Then dtbSections.Columns.Add(New DataColumn("Deleted", GetType(Integer)))
 
             'Summarise the items records into the header records.
             Dim iCount As Integer = 0
