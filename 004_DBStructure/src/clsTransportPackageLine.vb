@@ -49,8 +49,8 @@ Public Class clsTransportPackageLine
                         typTMS_TransportPackageLine.CNItemLineID = CLng(drwMyRow("CNItemLineID"))
 
                         '   ** The following fields are optional and may be NULL **	
-                        typTMS_TransportPackageLine.PrevPlanningID = CLng(drwMyRow("PrevPlanningID"))
-                        typTMS_TransportPackageLine.IsScanned = CInt(drwMyRow("IsScanned"))
+                        If Not IsDBNull(drwMyRow("PrevPlanningID")) Then typTMS_TransportPackageLine.PrevPlanningID = CLng(drwMyRow("PrevPlanningID"))
+                        If Not IsDBNull(drwMyRow("IsScanned")) Then typTMS_TransportPackageLine.IsScanned = CInt(drwMyRow("IsScanned"))
 
                         '   Add the element to the collection.
                         tTMS_TransportPackageLineList.Add(typTMS_TransportPackageLine)
@@ -107,12 +107,13 @@ Public Class clsTransportPackageLine
                 ' saved.
                 SaveTransportPackageLines = typConnection.dbcConnector.ExecTransaction(strSQL)
                 If SaveTransportPackageLines Then
-                    tmsPackageLine.ID = typConnection.dbcConnector.Identity
+                    If Not tmsPackageLine._IsDeleted AndAlso tmsPackageLine.ID <= 0 Then tmsPackageLine.ID = typConnection.dbcConnector.Identity
                 Else
                     Exit For
                 End If
             Next
         Catch ex As Exception
+            SaveTransportPackageLines = False
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex)
         End Try
     End Function
@@ -178,6 +179,7 @@ Public Class clsTransportPackageLine
                 strSQL &= " INNER JOIN TMS_Consignment ON TMS_Consignment.ID = TMS_TransportPackageLine.ConsignmentID "
                 strSQL &= $" WHERE TMS_TransportPackageLine.ID IN({String.Join(", ", lstPackageLineIDs)})"
                 strSQL &= $" AND TMS_Consignment.AutoDelivery = 1 AND TMS_Consignment.DeliveryDepotID = {typTransportPackage._CurrentDepotID}"
+                strSQL &= " ORDER BY TMS_TransportPackageLine.ConsignmentID"
                 dtsAutoDeliver = typConnection.dbcConnector.GetDataSet(strSQL)
                 ' A failed lookup is reported, but the removal still goes ahead. An errored
                 ' dataset does not count as non-empty later, so no auto delivery runs.
@@ -402,25 +404,6 @@ Public Class clsTransportPackageLine
                 ' This uses the line's own _ManifestLineID, not the package's manifest.
                 sbSQL.AppendLine(clsTMS_Manifest.GetSQL_RemoveAnyStatusTrackingFromManifest(New List(Of Long) From {typTMS_TransportPackageLine._ManifestLineID}, Nothing, New clsTrackingParams(typConnection), typConnection))
             End If
-            sbSQL.AppendLine(" INSERT INTO [TMS_TransportPackageLine] ")
-            sbSQL.AppendLine(" ( ")
-            sbSQL.AppendLine("  [TransportPackageID] ")
-            sbSQL.AppendLine(", [ConsignmentID] ")
-            sbSQL.AppendLine(", [CNItemLineID] ")
-            sbSQL.AppendLine(", [PrevPlanningID] ")
-            sbSQL.AppendLine(", [IsScanned] ")
-            sbSQL.AppendLine(" ) ")
-            sbSQL.AppendLine(" SELECT ")
-            sbSQL.AppendLine(typTMS_TransportPackageLine.TransportPackageID & " AS TransportPackageID")
-            sbSQL.AppendLine(", TMS_ConsignmentPlanning.ConsignmentID")
-            sbSQL.AppendLine(", TMS_ConsignmentPlanning.CNItemLineID")
-            sbSQL.AppendLine(", TMS_ConsignmentPlanning.ID ")
-            sbSQL.AppendLine(", " & typTMS_TransportPackageLine.IsScanned & " AS IsScanned")
-            sbSQL.AppendLine("FROM TMS_ConsignmentPlanning")
-            sbSQL.AppendLine("WHERE ID = " & typTMS_TransportPackageLine.PrevPlanningID)
-            sbSQL.AppendLine("And InActualFlag = 1")
-            sbSQL.AppendLine("And OutActualFlag = 0")
-            sbSQL.AppendLine()
             sbSQL.AppendLine("INSERT INTO [TMS_ConsignmentPlanning] ")
             sbSQL.AppendLine("( ")
             sbSQL.AppendLine("	  [ConsignmentID] ")
@@ -449,6 +432,25 @@ Public Class clsTransportPackageLine
             sbSQL.AppendLine("   , " & typTMS_TransportPackageLine.TransportPackageID)
             sbSQL.AppendLine("FROM TMS_ConsignmentPlanning")
             sbSQL.AppendLine("WHERE ID = " & typTMS_TransportPackageLine.PrevPlanningID & " And InActualFlag = 1 And OutActualFlag = 0")
+            sbSQL.AppendLine()
+            sbSQL.AppendLine(" INSERT INTO [TMS_TransportPackageLine] ")
+            sbSQL.AppendLine(" ( ")
+            sbSQL.AppendLine("  [TransportPackageID] ")
+            sbSQL.AppendLine(", [ConsignmentID] ")
+            sbSQL.AppendLine(", [CNItemLineID] ")
+            sbSQL.AppendLine(", [PrevPlanningID] ")
+            sbSQL.AppendLine(", [IsScanned] ")
+            sbSQL.AppendLine(" ) ")
+            sbSQL.AppendLine(" SELECT ")
+            sbSQL.AppendLine(typTMS_TransportPackageLine.TransportPackageID & " AS TransportPackageID")
+            sbSQL.AppendLine(", TMS_ConsignmentPlanning.ConsignmentID")
+            sbSQL.AppendLine(", TMS_ConsignmentPlanning.CNItemLineID")
+            sbSQL.AppendLine(", TMS_ConsignmentPlanning.ID ")
+            sbSQL.AppendLine(", " & typTMS_TransportPackageLine.IsScanned & " AS IsScanned")
+            sbSQL.AppendLine("FROM TMS_ConsignmentPlanning")
+            sbSQL.AppendLine("WHERE ID = " & typTMS_TransportPackageLine.PrevPlanningID)
+            sbSQL.AppendLine("And InActualFlag = 1")
+            sbSQL.AppendLine("And OutActualFlag = 0")
             sbSQL.AppendLine()
             ' This must stay after both INSERTs. It sets OutActualFlag to 1, and the INSERTs only
             ' pick the row while OutActualFlag is still 0.
