@@ -193,7 +193,7 @@ Public Class clsTransportPackageManifestLine
             ' When no planning IDs are passed, there is no filter and every joined row is copied;
             ' IDs 3 and 7 give IN(3,7).
             If Not lstPlanningIDs Is Nothing Then
-                sInsertSQL &= " WHERE TMS_TransportPackageLine.PrevPlanningID IN(" + String.Join(",", lstPlanningIDs) + ")"
+                sInsertSQL &= " WHERE TMS_TransportPackageLine.PrevPlanningID IN(" + If(lstPlanningIDs.Count = 0, "NULL", String.Join(",", lstPlanningIDs)) + ")"
             End If
 
             Return sInsertSQL
