@@ -357,6 +357,7 @@ Partial Public Class clsTransportPricingCommon
 
                         If intExtraCharge >= 0 Then
                             decVariableValueFromSearch = typConsignment.ExtraChargeLines(intExtraCharge).Quantity
+                            bolChargeRequired = True
                         Else
                             bolChargeRequired = False
                         End If
@@ -366,6 +367,9 @@ Partial Public Class clsTransportPricingCommon
                             decVariableValueFromSearch = 1
                             bolChargeRequired = True
                             bolIsOversizeLineExtraCharge = True
+                        Else
+                            decVariableValueFromSearch = 0
+                            bolChargeRequired = False
                         End If
 
                     Case Else
@@ -511,10 +515,11 @@ Partial Public Class clsTransportPricingCommon
                                     typSearch.SearchChangedQty()
                                     prcCode.LastPricingSearch = typSearch.Clone
 
-                                ' Unlike TONNES, decVariableValueFromSearch is not updated here,
-                                ' so the line is added with the quantity chosen before the search.
+                                ' As with TONNES, decVariableValueFromSearch is updated here, so
+                                ' the line is added with the quantity that was priced.
                                 Case eUOMType.M3
                                     typSearch.SearchQuantity = typConsignment.GetTotalCubic(-1)
+                                    decVariableValueFromSearch = typSearch.SearchQuantity
                                     typSearch.SearchChangedQty()
                                     prcCode.LastPricingSearch = typSearch.Clone
 
