@@ -1004,7 +1004,7 @@ Partial Public Class clsTransportPricingCommon
             ' Otherwise ChargeID is set to 0, and the filter at the end removes the line.
             If iHandUnload >= 0 Then
                 With typTempConsignment.ExtraChargeLines(iHandUnload)
-                    If .Rate > dOnForwardingLevy Then
+                    If .FixedAmount > dOnForwardingLevy Then
                         Dim dAdditional As Double = .FixedAmount - dOnForwardingLevy
                         .Quantity = 1
                         .Rate = dAdditional
@@ -1084,6 +1084,7 @@ Partial Public Class clsTransportPricingCommon
                 typConsignment.SubTotal = 0
                 typConsignment._ChargeOverrideSubtotal = YesNoType.Yes
                 typConsignment.ExtraCharges = typConsignment.ExtraChargeLines(iOnForwardingLevyIdx).Total
+                typConsignment.Total = gcmlFunction.RoundNumber((typConsignment.SubTotal + typConsignment.ExtraCharges), -1)
                 Dim lstCharges As List(Of cls_TMS_ConsignmentExtraCharges) = typConsignment.ExtraChargeLines.ToList
                 ' Lines are removed from the end backwards so the indexes not yet visited stay
                 ' valid.
