@@ -22,7 +22,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
 
             For Each typConLine In typConsignment.ConsolidatedConsignments
                 glConLineNumber.Clear()
-                If lFuelLevyConLine = 0 Or typConLine.ID < lFuelLevyConLine _
+                If (lFuelLevyConLine = 0 Or typConLine.ID < lFuelLevyConLine) And typConLine.PickupDepotID = typConsignment.PickupDepotID _
                         Then lFuelLevyConLine = typConLine.ID 'Used to put all non-fuel levy charges on the first label
                 For Each typLine In typConsignment.ConsignmentLines
                     If typLine.ConsignmentID = typConLine.ID Then
