@@ -147,7 +147,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                                     'Add On pricing and cubic
                                     _typCalc.TotalWeight_Commodity += clsChargeCommodity.Metrics.Weight
                                     _typCalc.TotalCubic_Commodity += clsChargeCommodity.Metrics.Cubic
-                                    typLineChargeDetail._CommodityDetail(i) = typCollectiveCommodity
+                                    typLineChargeDetail._CommodityDetail(i) = typCollectiveCommodity.Clone()
                                     ' For Assign_Weight_To_Suburbs_Commodities, cubic weight is
                                     ' used only when the overall type is Cubic_calculation.
                                     ' Otherwise the greater of cubic weight and actual weight is
@@ -178,7 +178,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                                         ' At commodity level, or after the chargeable commodity
                                         ' changes, quantity and total are added to the extra
                                         ' charge already made for this pricing code.
-                                        If (dctAddedExtraCharges.ContainsKey(typTempSearch.PricingCodeID) And (_eOverallMethod = LANTAVIA.Enums.enumConOverallPricingMethod.Commodity_level)) Or bPrevChargeableCommodityIDExists Then
+                                        If dctAddedExtraCharges.ContainsKey(typTempSearch.PricingCodeID) AndAlso ((_eOverallMethod = LANTAVIA.Enums.enumConOverallPricingMethod.Commodity_level) OrElse bPrevChargeableCommodityIDExists) Then
                                             decSrchQty += dctAddedExtraCharges.Item(typTempSearch.PricingCodeID)._CalcQuantity
                                             dblExtraLineTotal = dctAddedExtraCharges.Item(typTempSearch.PricingCodeID).Total + CDbl(typCollectiveCommodity.LineTotal)
                                             ' Once set, this stays True for the rest of this call.
@@ -227,7 +227,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                                                 dctAddedExtraCharges.Add(typTempSearch.PricingCodeID,
                                                                          typConsignment.ExtraChargeLines(lngExtraChargeLineNumber))
                                             End If
-                                            typLineChargeDetail._ExtraChargeDetails.Item(typAddPricingCode.prmPricingCode.ID).Add(i, typCollectiveCommodity)
+                                            typLineChargeDetail._ExtraChargeDetails.Item(typAddPricingCode.prmPricingCode.ID).Add(i, typCollectiveCommodity.Clone())
                                         End If
 
                                     End If
