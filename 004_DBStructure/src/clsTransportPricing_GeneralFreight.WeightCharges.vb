@@ -429,7 +429,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                                                     Else
                                                         'work out the total minimum amount still to be charged and divide it up in the same way
                                                         If decTotalCubic * typWeightSrch.VariableValue + typWeightSrch.FixedValue < typWeightSrch.MinimumValue Then
-                                                            decMinDiff = CDec((decTotalCubic * typWeightSrch.VariableValue + typWeightSrch.FixedValue) - typWeightSrch.MinimumValue)
+                                                            decMinDiff = CDec(typWeightSrch.MinimumValue - (decTotalCubic * typWeightSrch.VariableValue + typWeightSrch.FixedValue))
                                                         End If
                                                         If decTotalCubic > 0 Then decOverheadCharge = CDec(decMinDiff * (typLine.Metrics.Cubic / decTotalCubic))
                                                     End If
@@ -465,6 +465,8 @@ Partial Public Class clsTransportPricing_GeneralFreight
                                                 'this is the same as the main pricing code then use the real object
                                                 typLine.CommodityDetailDesc.AppendLine($"Weight {FormQty(typLine.Metrics.Weight)} {_sCubicUOM}s")
                                                 decCubicConversionRate = GetCubicConversionUnit(typConsignment, iLine, typMainPricingCode)
+                                                'take out the cubic weight this line added in the totals, it is added again below
+                                                typConsignment.CubicWeight -= typLine.CubicWeight
                                                 If typLine.Metrics.Cubic = 0 Then
                                                     'no cubic so the weight is used as it is
                                                     decWeightQty = CDec(typLine.Metrics.Weight)
@@ -474,6 +476,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                                                         typLine.CubicWeight = decWeightQty
                                                         typConsignment.CubicWeight += decWeightQty
                                                     End If
+                                                    If _bUseTonnesForWeightCalculation Then decWeightQty = decWeightQty / 1000
                                                 ElseIf typLine.Metrics.Cubic * decCubicConversionRate > typLine.Metrics.Weight Then
                                                     ' The cubic weight is charged when it is greater.
                                                     ' For example, 0.8 m3 x 250 = 200 against 150
@@ -502,8 +505,10 @@ Partial Public Class clsTransportPricing_GeneralFreight
                                                 End If
                                             Else
                                                 'not the main code so only the weight to use per item is needed
-                                                If typLine.Metrics.Cubic = 0 Or (typLine.Metrics.Cubic * decCubicConversionRate) > typLine.Metrics.Weight Then
+                                                If typLine.Metrics.Cubic = 0 Or (typLine.Metrics.Cubic * decCubicConversionRate) <= typLine.Metrics.Weight Then
                                                     decWeightQty = CDec(typLine.Metrics.Weight)
+                                                Else
+                                                    decWeightQty = CDec(typLine.Metrics.Cubic * decCubicConversionRate)
                                                 End If
                                                 If _bUseTonnesForWeightCalculation Then
                                                     decWeightQty = decWeightQty / 1000
@@ -684,7 +689,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                                                         End If
                                                     Else
                                                         If decWeightChargeQty * typWeightSrch.VariableValue + typWeightSrch.FixedValue < typWeightSrch.MinimumValue Then
-                                                            decMinDifference = CDec(decWeightChargeQty * typWeightSrch.VariableValue + typWeightSrch.FixedValue - typWeightSrch.MinimumValue)
+                                                            decMinDifference = CDec(typWeightSrch.MinimumValue - (decWeightChargeQty * typWeightSrch.VariableValue + typWeightSrch.FixedValue))
                                                         End If
                                                         If decWeightChargeQty > 0 Then
                                                             decOverheadCharge = decMinDifference * (typCommodityDetail.ChargedWeight / decWeightChargeQty)
