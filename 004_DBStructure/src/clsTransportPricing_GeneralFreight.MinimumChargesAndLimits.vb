@@ -145,43 +145,45 @@ Partial Public Class clsTransportPricing_GeneralFreight
                                 End Select
                             Next
 
-                            With typConsignment.ExtraChargeLines(intSelectedIndex)
-                                If .Override = YesNoType.No Then
-                                    .Quantity = 1
-                                    .Total = .Quantity * .Rate
-                                End If
-                                ' SubTotal plus the ApplyToMinimum extras is compared with the
-                                ' fixed amount. Example: FixedAmount 150, SubTotal 100, extras 20
-                                ' give a rate and total of 30.
-                                If Convert.ToDouble(typConsignment.SubTotal + decTotal) < .FixedAmount Then
-
-                                    Dim decFixed As Double = .FixedAmount - Convert.ToDouble(typConsignment.SubTotal + decTotal)
-                                    .Quantity = 1
-                                    .Rate = decFixed
-                                    .Total = decFixed
-
-                                    typConsignment.ExtraChargeCalcDescription.AppendLine(
-                                                                                         String.Format(
-                                                                                         "Adding {0} to the Subtotal of {1}{2} to achieve Consignment minimum of {3}",
-                                                                                         FormCurrency(decFixed),
-                                                                                         FormCurrency(typConsignment.SubTotal + decTotal),
-                                                                                         sAddedInfo,
-                                                                                         FormCurrency(.FixedAmount)
-                                                     ))
-
-                                Else
-                                    ' When the minimum is already met, a non-overridden levy line
-                                    ' gets ChargeID 0 so the filter below removes it. An
-                                    ' overridden line stays.
-                                    typConsignment.ExtraChargeCalcDescription.AppendLine("(Consignment minimum of " & FormCurrency(.FixedAmount) & " exceeded)")
+                            If intSelectedIndex > -1 Then
+                                With typConsignment.ExtraChargeLines(intSelectedIndex)
                                     If .Override = YesNoType.No Then
-                                        .Quantity = 0
-                                        .Total = 0
-                                        .ChargeID = 0
+                                        .Quantity = 1
+                                        .Total = .Quantity * .Rate
                                     End If
-                                End If
+                                    ' SubTotal plus the ApplyToMinimum extras is compared with the
+                                    ' fixed amount. Example: FixedAmount 150, SubTotal 100, extras 20
+                                    ' give a rate and total of 30.
+                                    If Convert.ToDouble(typConsignment.SubTotal + decTotal) < .FixedAmount Then
 
-                            End With
+                                        Dim decFixed As Double = .FixedAmount - Convert.ToDouble(typConsignment.SubTotal + decTotal)
+                                        .Quantity = 1
+                                        .Rate = decFixed
+                                        .Total = decFixed
+
+                                        typConsignment.ExtraChargeCalcDescription.AppendLine(
+                                                                                             String.Format(
+                                                                                             "Adding {0} to the Subtotal of {1}{2} to achieve Consignment minimum of {3}",
+                                                                                             FormCurrency(decFixed),
+                                                                                             FormCurrency(typConsignment.SubTotal + decTotal),
+                                                                                             sAddedInfo,
+                                                                                             FormCurrency(.FixedAmount)
+                                                         ))
+
+                                    Else
+                                        ' When the minimum is already met, a non-overridden levy line
+                                        ' gets ChargeID 0 so the filter below removes it. An
+                                        ' overridden line stays.
+                                        typConsignment.ExtraChargeCalcDescription.AppendLine("(Consignment minimum of " & FormCurrency(.FixedAmount) & " exceeded)")
+                                        If .Override = YesNoType.No Then
+                                            .Quantity = 0
+                                            .Total = 0
+                                            .ChargeID = 0
+                                        End If
+                                    End If
+
+                                End With
+                            End If
 
                             ' Removes every extra charge with ChargeID 0, not only the one cleared
                             ' above.
@@ -332,7 +334,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                         maxDimensions = maxDimensions.OrderByDescending(Function(x) x).ToList()
                     End If
 
-                    If Not bCheckMaxPerUnit AndAlso Not bUseMaxTotalWeight AndAlso (decMaxWeight <> 0 And gcmlFunction.RoundNumber(typLine.Weight / unitQty, 2) > decMaxWeight) Then
+                    If Not bCheckMaxPerUnit AndAlso Not bUseMaxTotalWeight AndAlso (decMaxWeight <> 0 AndAlso unitQty <> 0 AndAlso gcmlFunction.RoundNumber(typLine.Weight / unitQty, 2) > decMaxWeight) Then
                         sMessage = SetMessage("Weight", typCommodity.Code, typLine.LineNumber, "weight", decMaxWeight)
                     ElseIf maxDimensions(0) <> 0 And dimensions(0).Value > maxDimensions(0) Then
                         sMessage = SetMessage("Cubic", typCommodity.Code, typLine.LineNumber, dimensions(0).Description, maxDimensions(0))
@@ -428,7 +430,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
             Next
 
             'part 2 perform: test of consignment total
-            If bUseMaxTotalWeight AndAlso gcmlFunction.RoundNumber(decTotalWeight / lTotalUnitQty, 0) > decMaxAboveMax Then
+            If bUseMaxTotalWeight AndAlso lTotalUnitQty <> 0 AndAlso gcmlFunction.RoundNumber(decTotalWeight / lTotalUnitQty, 0) > decMaxAboveMax Then
                 ' Compares the average weight per unit over all lines with the largest commodity
                 ' maximum. Example: 900 kg over 2 units gives 450 against a maximum of 400, so
                 ' every line loses its commodity.
