@@ -61,7 +61,7 @@ Public Class clsSalesQuotePrint
 
 	Public Shared Sub PrintQuote(ByVal lQuoteID As Long, typConnection As IConnectionVars, Optional ByVal typSalesOrderQuote As cls_SalesOrder = Nothing, Optional ByVal pstPrinterSettings As PrinterSettings = Nothing, Optional ByVal sPdfOutputFolder As String = "", Optional ByVal sFilename As String = "")
 		Try
-			Dim prnEngine As New clsSalesQuotePrint(lQuoteID, typConnection)
+			Dim prnEngine As New clsSalesQuotePrint(lQuoteID, typConnection, typSalesOrderQuote)
 			' The PDF path is the folder and file name joined with no separator, so the folder
 			' must end with one. For example, "C:\Out\" & "Q1.pdf".
 			If sPdfOutputFolder = "" Then
@@ -93,7 +93,9 @@ Public Class clsSalesQuotePrint
                 ' With bPreview False and no printer or PDF target, PrintDocument only builds the
                 ' pages. They are all printed together once the loop ends.
                 Dim sNewPages() As String = prnEngine.PrintDocument(False, typConnection)
-                hstImages = prnEngine.Images
+                For Each objKey As Object In prnEngine.Images.Keys
+                    hstImages(objKey) = prnEngine.Images(objKey)
+                Next
                 Dim iCount As Integer = sPages.Length
                 ' Grows the array by the new page count. For example, 3 existing plus 2 new gives
                 ' indices 0 to 4, and an empty result leaves the size unchanged.
@@ -111,7 +113,7 @@ Public Class clsSalesQuotePrint
                 Dim pvwNewPreview As New PrintPreview(False)
                 pvwNewPreview.PrintToPrinter(sPages, typConnection.chlHandler.ApplicationObject, hstImages, True)
             End If
-            prnEngine.Dispose()
+            If prnEngine IsNot Nothing Then prnEngine.Dispose()
             prnEngine = Nothing
         Catch exError As Exception
 			typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, exError, MsgBoxStyle.Critical)
@@ -125,7 +127,7 @@ Public Class clsSalesQuotePrint
 	Public Shared Function PrintQuoteToPDF(ByVal lQuoteID As Long, ByVal sPdfOutputFolder As String, ByVal sFilename As String, ByVal typConnection As IConnectionVars, Optional ByVal typSalesOrderQuote As cls_SalesOrder = Nothing) As Boolean
 		Dim blnSuccess As Boolean
         Try
-            Dim prnEngine As New clsSalesQuotePrint(lQuoteID, typConnection)
+            Dim prnEngine As New clsSalesQuotePrint(lQuoteID, typConnection, typSalesOrderQuote)
             Dim sPages() As String = prnEngine.PrintDocument(True, typConnection, Nothing, sPdfOutputFolder & sFilename)
             ' True means pages were built. Errors while writing the PDF go to Err_Handler rather
             ' than into this result.
@@ -514,7 +516,8 @@ Public Class clsSalesQuotePrint
 			sLineXML = GetReportXML("LineDetail", iLineHeight, typConnection, Nothing)
             sNotesXML = GetReportXML("LineNotes", iNoteHeight, typConnection, Nothing)
 			' A measuring surface in millimetres, used only to wrap note text in Arial 10.
-			Dim bdg As DevExpress.XtraPrinting.BrickGraphics = New DevExpress.XtraPrinting.PrintingSystem().Graph
+			Dim prsNotes As New DevExpress.XtraPrinting.PrintingSystem()
+			Dim bdg As DevExpress.XtraPrinting.BrickGraphics = prsNotes.Graph
 			bdg.PageUnit = DevExpress.Drawing.DXGraphicsUnit.Millimeter
 			Dim fntNotes As Font = New Font("Arial", 10, FontStyle.Regular)
 
@@ -619,6 +622,7 @@ Public Class clsSalesQuotePrint
 				' page. Otherwise the line's own comment is used.
 				If _bLineContinued And _sRemainingNotes <> "" Then
 					sNotes = _sRemainingNotes
+					_sRemainingNotes = ""
 				ElseIf Not _bLineContinued Then
 					sNotes = _typSalesOrder.SalesOrderLines(_iLineCounter).Comment
 				End If
@@ -653,6 +657,11 @@ Public Class clsSalesQuotePrint
                             ' Once text remains and the space left would be less than a line
                             ' height, the rest of the note is kept for the next page.
                             If ((lCount < sNotes.Length) AndAlso (iAvailable - dblNoteHeight < iLineHeight)) Then
+                                stbDetail.Append(sNotesXML)
+                                stbDetail.Replace("%LineY1%", CStr(iHeight))
+                                stbDetail.Replace("%LineHeight%", CStr(dblNoteHeight))
+                                stbDetail.Replace("%LineNotes%", System.Web.HttpUtility.HtmlEncode(sNotes.Substring(0, lCount)))
+                                iSectionHeight = CInt(iSectionHeight + dblNoteHeight)
                                 _sRemainingNotes = sNotes.Substring(lCount)
                                 _bLineContinued = True
                                 _bMoreToCome = True
@@ -680,6 +689,8 @@ Public Class clsSalesQuotePrint
 					Exit For
 				End If
 			Next
+			fntNotes.Dispose()
+			prsNotes.Dispose()
 			GetLines = stbDetail.ToString
 		Catch exError As Exception
 			typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, exError, MsgBoxStyle.Critical)
@@ -771,6 +782,7 @@ Public Class clsSalesQuotePrint
 					End If
 				End With
                 If _bMoreToCome Then
+                    _iExtraChargesLineCounter += 1
                     Exit For
                 End If
 			Next
