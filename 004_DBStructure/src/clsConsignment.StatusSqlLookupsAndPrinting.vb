@@ -143,7 +143,7 @@ Partial Public Class clsConsignment
             If eSearch = AdvancedTextBox.eSearchField.ID Then
                 sSQL &= " WHERE [TMS_Consignment].[ID] = " & lID
             Else
-                If sCode = "" And sSearch1 = "" And sSearch2 = "" Then
+                If sCode = "" And sDescription = "" And sSearch1 = "" And sSearch2 = "" Then
                     Return False
                 End If
                 sSQL &= " WHERE "
