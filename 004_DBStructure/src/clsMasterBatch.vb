@@ -436,7 +436,7 @@ Public Class clsMasterBatch
             End If
 
         Catch ex As Exception
-            typConnection.dbcConnector.RollbackTransaction()
+            If bWithinTxn = False Then typConnection.dbcConnector.RollbackTransaction()
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
         Return bRetVal
