@@ -135,9 +135,7 @@ Public Class clsPricingAuditLog
       End If
 
     Catch ex As Exception
-      ' This rollback runs even when bWithinTxn is set, so an exception also ends the caller's
-      ' transaction.
-      typConnection.dbcConnector.RollbackTransaction()
+      If bWithinTxn = False Then typConnection.dbcConnector.RollbackTransaction()
       typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
     End Try
 
