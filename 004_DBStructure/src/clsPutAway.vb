@@ -232,7 +232,7 @@ Public Class clsPutAway
             End If
 
         Catch ex As Exception
-            typConnection.dbcConnector.RollbackTransaction()
+            If bWithinTxn = False Then typConnection.dbcConnector.RollbackTransaction()
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
 
         End Try
