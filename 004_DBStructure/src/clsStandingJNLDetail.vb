@@ -429,7 +429,7 @@ Public Class clsStandingJNLDetail
             Dim sCurrencyType As String = clsParamVar.GetValue(typConnection, "CURRENCY_TYPE", ReturnTypes.ID, lCurrencyID, ReturnTypes.Code, False, False)
 
             sSQL = " SELECT " & vbNewLine
-            sSQL &= " JD.* " & vbNewLine
+            sSQL &= " JD.[ID], JD.[JournalHeaderID], JD.[JournalLineNo], JD.[GL_LocationID], JD.[GL_AccountID], JD.[Amount], JD.[Description] " & vbNewLine
             sSQL &= " ,GL_LOC.Code AS [GL_Location]" & vbNewLine
             sSQL &= " ,GL_ACC.GL_AccountNo AS [GL_AcctNo] " & vbNewLine
             sSQL &= " ," & clsCommonFunctions.GetSQL_MLField(typConnection, "AccountName", "ACC", "ACC_ML", "GL_AcctName") & vbNewLine
