@@ -275,6 +275,7 @@ Public Class clsServerCustomerOrderBulkPick
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
+        Return New cls_ServerCustomerOrderBulkPick()
     End Function
 
     ' This Function takes in a WHERE clause and returns the cls_ServerCustomerOrderBulkPick entities that match that WHERE clause
