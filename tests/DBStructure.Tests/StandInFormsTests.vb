@@ -464,6 +464,14 @@ Public Class StandInFormsTests
         Assert.Equal({"-4"}, ReadLines("SELECT [Qty] FROM [WMS_StockTransaction] WHERE [TransactionType] = @Type", " ", New Hashtable From {{"@Type", CInt(StockTransType.STOCKDESPATCH)}}))
         Assert.Equal({DBStructure.clsCustomerOrderPhysicalStatusVariables.GetStatusID(eCustOrdPhysicalStatus.Despatched, gtypConnection) & " 1"},
                      ReadLines("SELECT [CustomerOrder].[OperationalStatusID], [TMS_Manifest].[LabelsVerifiedFlag] FROM [CustomerOrder], [TMS_Manifest]", " "))
+
+        ' Labels verified for a bulk slip already closed (status 3): passed over, and no transaction is left open behind it.
+        htValues("@SlipID") = Insert("INSERT INTO [CustomerOrderBulkSlip] ([SlipNumber], [StatusID]) VALUES ('S1', 3)", htValues)
+        htValues("@VerificationID") = Insert("INSERT INTO [ServerLabelVerification] ([ManifestID], [BulkSlipID], [ShortLabelVerifyFlag]) VALUES (@ManifestID, @SlipID, 0)", htValues)
+        Insert("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [UserID]) VALUES (@Type, @VerificationID, 0, GETDATE(), @UserID)", htValues)
+        DBStructure.clsServerQueue.ProcessQueue(gtypConnection, Nothing, True)
+        Assert.Equal(New String() {}, ReadLines("SELECT [LastError] FROM [ServerQueue]", " "))
+        Assert.False(gtypConnection.dbcConnector.IsInTransaction)
     End Sub
 
     <Fact>
