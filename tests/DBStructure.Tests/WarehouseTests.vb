@@ -91,6 +91,17 @@ Public Class WarehouseTests
         Assert.Equal(-4D, CDec(Scalar("SELECT [Qty] FROM [WMS_StockTransaction] WHERE [TransactionType] = @Type AND [ReferenceID] = @OrderID",
                                       New Hashtable From {{"@Type", CInt(StockTransType.STOCKDESPATCH)}, {"@OrderID", lOrderID}})))
         Assert.Equal("", gchlHandler.GetMessageHistory())
+
+        ' Two more in at a cost of 2.5, under a comma-decimal culture: the line keeps its cost.
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [ProductCost] ([ProductID], [EffectiveDate], [CostPrice]) VALUES (@ProductID, @When, 2.5)", New Hashtable From {{"@ProductID", _lProductID}, {"@When", Today.AddDays(-1)}}))
+        Dim culSaved As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.True(Adjust(2), gchlHandler.GetMessageHistory())
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culSaved
+        End Try
+        Assert.Equal(2.5D, CDec(Scalar("SELECT MAX([ProductCost]) FROM [WMS_StockAdjustmentLine]")))
     End Sub
 
     <Fact>
