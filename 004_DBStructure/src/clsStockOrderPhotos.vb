@@ -226,11 +226,11 @@ Public Class clsStockOrderPhotos
                     Dim Picture As String = ""
                     For Each row As DataRow In dtsLocal.Tables(0).Rows
                         Picture = row("PDAUID")
-                        sLastUserID = row("LastUserID")
+                        sLastUserID = If(IsDBNull(row("LastUserID")), "0", row("LastUserID").ToString)
                         ' Only a positive LastUserID replaces the current user, so the
                         ' inserted and deleted rows are attributed to the uploader. Zero or
-                        ' negative keeps the caller's user. The caller's user is put back
-                        ' after the loop.
+                        ' negative keeps the caller's user, and so does a null. The caller's
+                        ' user is put back at every exit.
                         If CDbl(sLastUserID) > 0 Then
                             typConnection.chlHandler.UserID = sLastUserID
                         End If
