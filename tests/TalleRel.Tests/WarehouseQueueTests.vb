@@ -127,13 +127,16 @@ Public Class WarehouseQueueTests
              New Hashtable From {{"@Folder", IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "STOCKORDER_PHOTO")}})
         Dim stmPhoto As New IO.MemoryStream
         Call New Drawing.Bitmap(3, 3).Save(stmPhoto, Drawing.Imaging.ImageFormat.Jpeg)
-        Dim htPhoto As New Hashtable From {{"@ID", typOrder.ID}, {"@LineID", typOrder.StockOrderLines(0).ID}, {"@PDAUID", "SOP" & _iWarehouse}, {"@Photo", stmPhoto.ToArray}}
+        Dim htPhoto As New Hashtable From {{"@ID", typOrder.ID}, {"@LineID", typOrder.StockOrderLines(0).ID}, {"@PDAUID", "SOP" & _iWarehouse}, {"@PDAUID2", "SOPN" & _iWarehouse}, {"@Photo", stmPhoto.ToArray}}
         Exec("INSERT INTO [ServerStockOrderPhoto] ([PDAUID], [StockOrderID], [StockOrderLineID], [PhotoData], [LastUserID]) VALUES (@PDAUID, @ID, @LineID, @Photo, 1)", htPhoto)
+        ' A second photo whose uploader the handheld did not record.
+        Exec("INSERT INTO [ServerStockOrderPhoto] ([PDAUID], [StockOrderID], [StockOrderLineID], [PhotoData], [LastUserID]) VALUES (@PDAUID2, @ID, @LineID, @Photo, NULL)", htPhoto)
 
         Queue(eServerQueueReferenceType.Receipt, typOrder.ID, eServerQueueAction.Update)
 
         htPhoto.Add("@File", "%" & sFile)
         Assert.Equal(1, ServerTests.RowCount("SELECT * FROM [StockOrderPhoto] WHERE [PDAUID] = @PDAUID AND [StockOrderID] = @ID AND [StockOrderLineID] = @LineID AND [FileName] LIKE @File", htPhoto))
+        Assert.Equal(1, ServerTests.RowCount("SELECT * FROM [StockOrderPhoto] WHERE [PDAUID] = @PDAUID2 AND [StockOrderID] = @ID", htPhoto))
         Assert.Equal(0, ServerTests.RowCount("SELECT * FROM [ServerStockOrderPhoto] WHERE [StockOrderID] = @ID", htPhoto))
         ' The image is written where the row says (GDI+ under Mono takes the code's backslash into the file's name).
         Assert.NotEmpty(IO.Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*" & sFile, IO.SearchOption.AllDirectories))
