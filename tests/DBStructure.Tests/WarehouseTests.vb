@@ -246,6 +246,19 @@ Public Class WarehouseTests
             Assert.True(.CommitTransaction(), Why())
         End With
         Assert.Equal(11D, CDec(DBStructure.clsStocktakeLine.GetStocktakeLines(lStocktakeID, False, gtypConnection)(0)("CountQty")))
+
+        ' Recounted where the decimal separator is a comma: the first count made 7.5, and a half more counted.
+        typLines(0).CountLines(0).CountQty = 7.5
+        typLines(0).CountLines.Add(New cls_StocktakeLineCount With {.CountQty = 0.5, .EnteredQty = 0.5, .EnteredByID = gchlHandler.UserID, .EnteredDate = Now})
+        Dim culSaved As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.True(DBStructure.clsStocktakeLineCount.SaveCountLines(typLines, 0, gtypConnection), Why())
+            Assert.True(DBStructure.clsStocktakeLineCount.SummariseCountLines(New cls_Stocktake With {.ID = lStocktakeID}, gtypConnection), Why())
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culSaved
+        End Try
+        Assert.Equal(12D, CDec(DBStructure.clsStocktakeLine.GetStocktakeLines(lStocktakeID, False, gtypConnection)(0)("CountQty")))
         Assert.Equal("", gchlHandler.GetMessageHistory())
     End Sub
 
