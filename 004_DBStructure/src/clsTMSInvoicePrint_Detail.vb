@@ -44,8 +44,7 @@ Public Class clsTMSInvoicePrint_Detail
     Private _typCompanyInfo As cls_CompanyInfo
     Private _typDebtor As cls_Debtor
     ''' <summary>
-    ''' Running totals added as each line footer is written. _decCurTotal also decides whether
-    ''' GetLines still runs.
+    ''' Running totals added as each line footer is written.
     ''' </summary>
     Private _decCurTotal As Decimal
     Private _decGSTTotal As Decimal
@@ -67,6 +66,7 @@ Public Class clsTMSInvoicePrint_Detail
     ''' Keeps the summary to a single page.
     ''' </summary>
     Private _bHasPrintedSummary As Boolean
+    Private _bHasPrintedPriceCalc As Boolean
     Private _decTotalFuelLevy As Decimal
 
 #Region " Language Support Variables "
@@ -79,6 +79,7 @@ Public Class clsTMSInvoicePrint_Detail
     Private Shared _lLastLanguageID As Long
     Private Shared _dteLastUpdated As Date
     Private Shared _sReprint As String
+    Private Shared _sLastFormatName As String
 
 #End Region
 
@@ -86,8 +87,8 @@ Public Class clsTMSInvoicePrint_Detail
     Private _decWgtTotal As Decimal
     Private _decExtraChargesTotal As Decimal
     ''' <summary>
-    ''' Shared by all instances and set only by the detail entry points. Other prints read the
-    ''' consignment loaded last, or the empty initial one.
+    ''' Shared by all instances and loaded by the detail entry points. The standard prints reset
+    ''' it to an empty consignment.
     ''' </summary>
     Private Shared _typConsignment As New cls_TMS_Consignment
     Private Shared _sInvoiceFileFormat As String = "%INVOICENO% - %CUSTOMERNAME%"
@@ -102,6 +103,7 @@ Public Class clsTMSInvoicePrint_Detail
         Try
             If typInvoice Is Nothing Then typInvoice = clsInvoice.GetInvoiceDetail(lInvoiceID, typConnection)
 
+            _typConsignment = New cls_TMS_Consignment
             Dim cls As New clsTMSInvoicePrint_Detail(typInvoice, typConnection, "INVOICE_PRINTING_FORMAT")
             cls.PrintDocument(True, False)
         Catch ex As Exception
@@ -268,14 +270,17 @@ Public Class clsTMSInvoicePrint_Detail
             lblProgress.Text = "0 / " & CStr(dicInvoiceIDs.Count)
             For Each lInvoiceID As Long In dicInvoiceIDs.Keys
                 typInvoice = clsInvoice.GetInvoiceDetail(lInvoiceID, typConnection)
+                _typConsignment = New cls_TMS_Consignment
                 ' A new instance per invoice gives each one fresh pagination and totals, while the
                 ' shared template cache is reused.
                 Dim clsTMSInvoicePrint_Detail As New clsTMSInvoicePrint_Detail(typInvoice, typConnection, "INVOICE_PRINTING_FORMAT")
                 ' PrintDocument marks each invoice printed while its pages are built, before the
                 ' batch is sent.
                 aryPrintPages = clsTMSInvoicePrint_Detail.PrintDocument(False, False)
-                ' Each pass replaces the table, so the printer receives the last invoice's images.
-                hstImages = clsTMSInvoicePrint_Detail.Images
+                ' Each pass adds this invoice's images to the table sent to the printer.
+                For Each oKey As Object In clsTMSInvoicePrint_Detail.Images.Keys
+                    hstImages(oKey) = clsTMSInvoicePrint_Detail.Images(oKey)
+                Next
 
                 lPages = arrPages.Length
                 ' Grows the array by the new page count. Example: 3 pages held and 2 new give an
@@ -326,8 +331,9 @@ Public Class clsTMSInvoicePrint_Detail
                     ' template changed since.
                     _dteLastUpdated = dv(0)("LastUpdated")
 
-                    'Store the current language ID
+                    'Store the current language ID and format name
                     _lLastLanguageID = _typConnection.chlHandler.Language.CurrentLanguageID
+                    _sLastFormatName = sInvoicePrintingFormat
                 ' An empty result leaves the cache and the stored language ID as they were.
                 Case TrueFalseErrorType.Is_Empty
                     'no action
@@ -364,9 +370,9 @@ Public Class clsTMSInvoicePrint_Detail
             _typTerms = _typConnection.prmParameters.GetParamClass("TRADING_TERMS", _typDebtor.TermsID)
 
             ' The shared cache is reloaded when nothing is cached, when the user's language
-            ' changed, or when a template changed since the last load. It holds the sections of
-            ' whichever format name was loaded last.
-            If _hstFormats Is Nothing Or _lLastLanguageID <> _typConnection.chlHandler.Language.CurrentLanguageID Then
+            ' changed, when another format name is asked for, or when a template changed since the
+            ' last load. It holds the sections of whichever format name was loaded last.
+            If _hstFormats Is Nothing Or _lLastLanguageID <> _typConnection.chlHandler.Language.CurrentLanguageID Or _sLastFormatName <> sInvoiceFormatName Then
                 LoadFormats(sInvoiceFormatName)
             ElseIf clsCommonFunctions.IsUpdatedSince(_dteLastUpdated, sInvoiceFormatName, typConnection) Then
                 LoadFormats(sInvoiceFormatName)
@@ -608,16 +614,17 @@ Public Class clsTMSInvoicePrint_Detail
                     sFooter = "DocumentFooter"
                 End If
             End If
-            stbBuilder.Append(GetReportXML(sFooter, iSectionHeight))
-            ' When the closing footer does not fit below the content, a PageFooter is added here
+            Dim sSection As String = GetReportXML(sFooter, iSectionHeight)
+            ' When the closing footer does not fit below the content, a PageFooter replaces it here
             ' and one more page is forced. _bFinalFooter makes that page carry only the header and
             ' footer. Example: content reaches 250 and DocumentFooter is 60 high; 297 - 250 = 47 <
             ' 60, so an extra page follows. The ByRef height now holds the PageFooter height.
             If Not _bMoreToCome And _dPageHeight - _iCurrPageHeight < iSectionHeight Then
                 _bMoreToCome = True
                 _bFinalFooter = True
-                stbBuilder.Append(GetReportXML("PageFooter", iSectionHeight))
+                sSection = GetReportXML("PageFooter", iSectionHeight)
             End If
+            stbBuilder.Append(sSection)
             ' %LineY1% is the content height reached on this page, so the footer is drawn directly
             ' below the last section.
             stbBuilder.Replace("%LineY1%", _iCurrPageHeight)
@@ -691,10 +698,9 @@ Public Class clsTMSInvoicePrint_Detail
 						_iCurrPageHeight += iCreditLine
 						iCreditLine = 0
 					Else
-						' _decCurTotal grows only when a consignment footer is written. GetLines
-						' therefore runs on each page until a footer with a nonzero amount has
-						' been written, and later pages get no invoice lines.
-						If _decCurTotal = 0 Then
+						' GetLines runs on each page until every invoice line has been written;
+						' _iLineCounter holds the line where the previous page stopped.
+						If _typInvoice.InvoiceLines Is Nothing OrElse _iLineCounter < _typInvoice.InvoiceLines.Length Then
 							_stbCurrentPage.Append(GetLines(_dPageHeight - _iCurrPageHeight - _iFooterHeight, iCreditLine, bIsDetailInvoice, iPriceCalculation_Y))
 							_iCurrPageHeight += iCreditLine
 							iCreditLine = 0
@@ -707,11 +713,12 @@ Public Class clsTMSInvoicePrint_Detail
 						iCreditLine = 0
 					End If
 
-                    If Not _bMoreToCome Then
+                    If Not _bMoreToCome And Not _bHasPrintedPriceCalc Then
                         ''consign pricing details.
                         _stbCurrentPage.Append(GetConsignmentPriceCalcDetail(_dPageHeight - _iCurrPageHeight - _iFooterHeight, iCreditLine, bIsDetailInvoice, iPriceCalculation_Y))
                         _iCurrPageHeight += iCreditLine
                         iCreditLine = 0
+                        _bHasPrintedPriceCalc = Not _bMoreToCome
                     End If
 
                     ' Remittance details are left off credit notes and off documents where
@@ -1078,11 +1085,10 @@ Public Class clsTMSInvoicePrint_Detail
                     With _typInvoice.InvoiceLines(_iLineCounter)
                         stbBuilder.Replace("%ChargeAmount%", HtmlEncode(_typConnection.mlpProcessor.FormatNumber(.NumField3, "Currency")))
                         stbBuilder.Replace("%TotalAmount%", HtmlEncode(_typConnection.mlpProcessor.FormatNumber(.Amount, "Currency")))
-                        ' %TotalGST% and %TotalAmountBeforeGST% use the invoice's total tax, not
-                        ' this line's. Example: a line amount of 110 with invoice tax of 10 gives
-                        ' 100.
-                        stbBuilder.Replace("%TotalGST%", HtmlEncode(_typConnection.mlpProcessor.FormatNumber(_typInvoice.TotalTax, "Currency")))
-                        stbBuilder.Replace("%TotalAmountBeforeGST%", HtmlEncode(_typConnection.mlpProcessor.FormatNumber(.Amount - _typInvoice.TotalTax, "Currency")))
+                        ' %TotalGST% and %TotalAmountBeforeGST% use this line's GST. Example: a
+                        ' line amount of 110 with line GST of 10 gives 100.
+                        stbBuilder.Replace("%TotalGST%", HtmlEncode(_typConnection.mlpProcessor.FormatNumber(.NumField3, "Currency")))
+                        stbBuilder.Replace("%TotalAmountBeforeGST%", HtmlEncode(_typConnection.mlpProcessor.FormatNumber(.Amount - .NumField3, "Currency")))
                         ' Totals grow only when the footer fits. If it does not, "" is returned
                         ' and the section height is left unchanged.
                         _decGSTTotal += .NumField3
@@ -1233,10 +1239,12 @@ Public Class clsTMSInvoicePrint_Detail
 			Dim dteDate As Date
 			Dim iAvailableCache As Integer
 			Dim sFuelLevyPercent As String = ""
-			' These totals are reset on every call, so the summary shows the volume and weight of
-			' the sublines from the latest call only.
-			_decVolTotal = 0.0
-			_decWgtTotal = 0.0
+			' These totals are reset only when the first line starts, so the summary shows the
+			' volume and weight of every line.
+			If _iLineCounter = 0 And _iSubLineCounter = 0 Then
+				_decVolTotal = 0.0
+				_decWgtTotal = 0.0
+			End If
 			Dim lConsignmentID As Long = 0
 			' NumField1 of the invoice line is the consignment ID, the same field the detail entry
 			' points use to load the consignment.
@@ -1548,17 +1556,17 @@ Public Class clsTMSInvoicePrint_Detail
             lHeight = _iCurrPageHeight
 
             ' Now due covers transactions from 13 days before the week end at 00:00 up to the week
-            ' end at 23:23:59, leaving out credit documents that reference this invoice. Overdue
-            ' covers everything up to 23:23:59 on the day before that start, with no lower bound.
+            ' end at 23:59:59, leaving out credit documents that reference this invoice. Overdue
+            ' covers everything up to 23:59:59 on the day before that start, with no lower bound.
             ' Example: a week end on the 20th gives now due from the 7th to the 20th and overdue
             ' up to the 6th.
             dteCurrentTo = _dteWeekEnd.AddDays(-13)
             dteCurrentTo = New Date(dteCurrentTo.Year, dteCurrentTo.Month, dteCurrentTo.Day, 0, 0, 0)
-            dteCurrentFrom = New Date(_dteWeekEnd.Year, _dteWeekEnd.Month, _dteWeekEnd.Day, 23, 23, 59)
+            dteCurrentFrom = New Date(_dteWeekEnd.Year, _dteWeekEnd.Month, _dteWeekEnd.Day, 23, 59, 59)
             _decExistDue = GetDebtorTransactionAmount(dteCurrentTo, dteCurrentFrom, _typInvoice.ID)
 
             dteCurrentFrom = dteCurrentTo.AddDays(-1)
-            dteCurrentFrom = New Date(dteCurrentFrom.Year, dteCurrentFrom.Month, dteCurrentFrom.Day, 23, 23, 59)
+            dteCurrentFrom = New Date(dteCurrentFrom.Year, dteCurrentFrom.Month, dteCurrentFrom.Day, 23, 59, 59)
             ' Nothing becomes Date.MinValue, whose year is 1, so no lower date bound is added.
             _decOverDue = GetDebtorTransactionAmount(Nothing, dteCurrentFrom, 0)
 
