@@ -423,15 +423,21 @@ Public Class clsTMSPOP
             Else
                 Call typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, Exc, MsgBoxStyle.Critical)
             End If
+            ' Dispose leaves dbcConnector Nothing, so a connection already closed above is not
+            ' closed again.
+            If typConnection IsNot Nothing AndAlso typConnection.dbcConnector IsNot Nothing Then
+                typConnection.dbcConnector.CloseDatabase()
+                CType(typConnection, IDisposable).Dispose()
+            End If
             RaiseEvent ProcessingComplete(Me, New EventArgs)
         End Try
     End Function
     Public Shared Function ProcessPDAPickups(ByVal typConnection As IConnectionVars, ByRef lstRepriceConsignments As List(Of Long)) As Boolean
         Dim bSuccess As Boolean = False
+        Dim lMySelectedUserID As Long = typConnection.chlHandler.UserID
 
         Try
             Dim lstManifestIDs As New List(Of Long)
-            Dim lMySelectedUserID As Long = typConnection.chlHandler.UserID
             Dim lThisUserID As Long = 0
             Dim lDriverID As Long = 0
             Dim typTrackingParams As New clsTrackingParams(typConnection)
@@ -468,7 +474,7 @@ Public Class clsTMSPOP
                 ' last lookup gave no user. Consecutive POPs from the same driver reuse the cached
                 ' user. The chosen user is written to chlHandler.UserID so that the later
                 ' tracking, scan and event calls run under the driver's user. It is set back
-                ' before the method ends normally.
+                ' when the method ends.
                 If typTMS_POP.DriverID <> lDriverID Or typTMS_POP.DriverID = 0 Or lThisUserID = 0 Then
                     ' Get the ManifestLineID
                     Dim lManifestLineID As Long
@@ -717,11 +723,11 @@ Public Class clsTMSPOP
                 'Check for next job sms (for drivers connected to a booking <taxi ride or similar> not xcs jobs)
                 clsTMS_Manifest.CheckForNextJobSMSAfterPickupOrDelivery(lManifestID, typConnection)
             Next
-
-            ' Set the user id back
-            typConnection.chlHandler.UserID = CInt(lMySelectedUserID)
         Catch Exc As Exception
             Call typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, Exc, MsgBoxStyle.Critical)
+        Finally
+            ' Set the user id back, after an exception too
+            typConnection.chlHandler.UserID = CInt(lMySelectedUserID)
         End Try
 
         ProcessPDAPickups = bSuccess
