@@ -136,8 +136,8 @@ Partial Public Class clsTMSPOD
                 sSQL &= ", " & typConnection.dbcConnector.Str2SQL(.ReceivedBy)
                 sSQL &= ", " & .ConditionID
                 sSQL &= ", " & typConnection.dbcConnector.Str2SQL(.ConditionNote)
-                sSQL &= ", " & .Latitude
-                sSQL &= ", " & .Longitude
+                sSQL &= ", " & .Latitude.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                sSQL &= ", " & .Longitude.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sSQL &= ", " & .ConsignmentID
                 sSQL &= ", " & .ManifestID
                 sSQL &= ", " & typConnection.dbcConnector.Date2SQL(.DateArrived)
@@ -220,6 +220,13 @@ Partial Public Class clsTMSPOD
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name,
                                                      ex,
                                                      MsgBoxStyle.Critical)
+            End If
+
+            ' Dispose leaves dbcConnector Nothing, so a connection already closed above is not
+            ' closed again.
+            If typConnection Is Nothing = False AndAlso typConnection.dbcConnector Is Nothing = False Then
+                typConnection.dbcConnector.CloseDatabase()
+                typConnection.Dispose()
             End If
 
             RaiseEvent ProcessingComplete(Me, New System.EventArgs)
