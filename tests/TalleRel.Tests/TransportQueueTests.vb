@@ -253,12 +253,16 @@ Public Class TransportQueueTests
     Public Sub PDADeliveriesQueue_DeliversAConsignmentSignedForOffAnyRun_ThroughItsProcedure()
         Dim typRunsheet As cls_TMS_Manifest = Nothing
         Dim typConsignment As cls_TMS_Consignment = BookOntoManifest(e_ManifestType.Delivery, typRunsheet)
+        ' Its pallet, to go on the POD (its row ID is not the consignment's).
+        Assert.True(Connection.dbcConnector.ExecSQL("INSERT INTO [TMS_ConsignmentPallet] ([ID], [ConsignmentID], [PalletCompanyID], [QtyIn], [PalletTransferNo], [IsOnPOD]) VALUES (@ID + 1000, @ID, 1, 2, 'T2', 1)",
+                                                    New Hashtable From {{"@ID", typConsignment.ID}}))
         QueuePOD("PDA2-1", typConsignment, 0, Nothing)
 
         Assert.True(New clsServer().ProcessTalleRelTasks())
 
         Assert.True(ServerTests.WaitFor(Function() ServerTests.RowCount("SELECT * FROM [PDA_UpdateQueue]") = 0))
         Assert.Equal(1, ServerTests.RowCount("SELECT * FROM [TMS_POD] WHERE [PDAUID] = 'PDA2-1' AND [SignatureImage] IS NULL AND [ConsignmentID] = @ID", New Hashtable From {{"@ID", typConsignment.ID}}))
+        Assert.Equal(1, ServerTests.RowCount("SELECT * FROM [TMS_ConsignmentPallet] WHERE [ConsignmentID] = @ID AND [PODID] = (SELECT [ID] FROM [TMS_POD] WHERE [PDAUID] = 'PDA2-1')", New Hashtable From {{"@ID", typConsignment.ID}}))
         Assert.Equal({CInt(e_TrackingStatus.Delivered), CInt(e_TrackingStatus.Delivered)}, LineStatuses(typRunsheet.ID))
         Assert.Equal(CInt(eConsignOperStatus.Delivered), clsParamVar.GetEnum(Connection, "CONSIGN_OPER_STATUS", clsConsignment.GetConsignment(typConsignment.ID, Connection, False, False).PhysicalStatusID))
     End Sub
