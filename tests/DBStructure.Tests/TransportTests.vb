@@ -247,6 +247,19 @@ Public Class TransportTests
         StartOnNewDatabase("TransportManifestRunTest")
         SetUpCustomerAndCarrier()
         Dim typManifest As cls_TMS_Manifest = ManifestOf(BookTwoLines(), e_ManifestType.Line_Haul, 2, 0)
+        ' Its truck's lock, of a user gone for an hour, is past AUTO_RELEASE_TIME's half hour and released; a second
+        ' truck's lock, of a user still at work, holds the run until it is gone.
+        Dim lLockTypeID As Long = Insert("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('RECORD_LOCK_TYPE', '284', 'Manifest fleet', 284)")
+        clsParamVar.Reset(gtypConnection, "RECORD_LOCK_TYPE")
+        Insert("INSERT INTO [ClientPreferences] ([GroupNameID], [FieldName], [DefaultID]) VALUES (0, 'AUTO_RELEASE_TIME', 30)")
+        Insert("INSERT INTO [RecordLock] ([RefTypeID], [ReferenceID], [UserID], [IsDisconnected], [DisconnectedDate]) SELECT @Type, [FleetID], 1, 1, @Gone FROM [TMS_ManifestFleet] WHERE [ManifestID] = @ID",
+               New Hashtable From {{"@Type", lLockTypeID}, {"@Gone", Now.AddHours(-1)}, {"@ID", typManifest.ID}})
+        Dim lTruckID As Long = Insert("INSERT INTO [Fleet] ([FleetNo], [FleetStatusID]) VALUES ('TRUCK2', @Available)", New Hashtable From {{"@Available", clsParamVar.GetID(gtypConnection, "VEHICLE_STATUS", eFleetStatus.Available)}})
+        Insert("INSERT INTO [TMS_ManifestFleet] ([FleetID], [ManifestID]) VALUES (@Fleet, @ID)", New Hashtable From {{"@Fleet", lTruckID}, {"@ID", typManifest.ID}})
+        Dim lLockID As Long = Insert("INSERT INTO [RecordLock] ([RefTypeID], [ReferenceID], [UserID]) VALUES (@Type, @Fleet, 1)", New Hashtable From {{"@Type", lLockTypeID}, {"@Fleet", lTruckID}})
+        Assert.False(clsTMS_Manifest.SetManifestToInTransit(gtypConnection, typManifest.ID))
+        Insert("DELETE FROM [RecordLock] WHERE [ID] = @ID", New Hashtable From {{"@ID", lLockID}})
+        gchlHandler.GetMessageHistory()
 
         Assert.True(clsTMS_Manifest.SetManifestToInTransit(gtypConnection, typManifest.ID), gchlHandler.GetMessageHistory())
         Assert.Equal(CInt(e_ManifestStatus.InTransit), clsParamVar.GetEnum(gtypConnection, "MANIFEST_STATUS", clsTMS_Manifest.GetTMS_Manifest(typManifest.ID, gtypConnection).StatusID))
