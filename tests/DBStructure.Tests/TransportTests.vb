@@ -192,6 +192,19 @@ Public Class TransportTests
 
         Assert.Equal({20D, 100D}, typLight.ConsignmentLines.Select(Function(l) l.LineTotal))
         Assert.Equal({120D, 90D}, typHeavy.ConsignmentLines.Select(Function(l) l.LineTotal))
+
+        ' Skids are checked against their parent commodity's 500 kg a unit: a line of skids without
+        ' items is passed over, and the next line, one skid of 600 kg, is over it.
+        Dim lPalletID As Long = Insert("INSERT INTO [Param] ([Param], [Code], [Description], [NumField5]) VALUES ('COMMODITY', 'PALLET', 'Pallet', 500)")
+        Dim lSkidID As Long = Insert("INSERT INTO [Param] ([Param], [Code], [Description], [NumField3]) VALUES ('COMMODITY', 'SKID', 'Skid', @Pallet)", New Hashtable From {{"@Pallet", lPalletID}})
+        Dim typSkids As cls_TMS_Consignment = BookTwoLines(2, 40, 600)
+        typSkids.ConsignmentLines(0).Items = 0
+        Array.ForEach(typSkids.ConsignmentLines, Sub(l) l.CommodityID = lSkidID)
+        gchlHandler.GetMessageHistory()
+        clsPricingInstance.GetConsignmentPricing(gtypConnection).ConsignmentPricing(typSkids)
+        Assert.Equal(YesNoType.Yes, typSkids.DimensionsExceededFlag)
+        Dim sMessages As String = gchlHandler.GetMessageHistory()
+        Assert.True(sMessages = "", sMessages)
     End Sub
 
     <Fact>
