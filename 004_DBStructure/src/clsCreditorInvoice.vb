@@ -293,10 +293,7 @@ Public Class clsCreditorInvoice
 
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
-            ' This rollback runs whether or not bWithinTransaction is set, so an exception
-            ' here also ends a transaction the caller opened. The insert only rolls back a
-            ' transaction it started itself.
-            typConnection.dbcConnector.RollbackTransaction()
+            If Not bWithinTransaction Then typConnection.dbcConnector.RollbackTransaction()
             bSuccess = False
         End Try
 
