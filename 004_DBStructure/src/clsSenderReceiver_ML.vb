@@ -156,10 +156,7 @@ Public Class clsSenderReceiver_ML
 	''' </summary>
 	Public Shared Function IsExist_SenderReceiver_ML(ByVal lSenderReceiverID As Long, ByVal iLanguageID As Integer, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars) As Boolean
 		Try
-			Dim sSQL As String = ""
-			sSQL = GetSQL_SenderReceiver_ML(" WHERE " & "[SenderReceiverID] = " & lSenderReceiverID & " AND [LanguageID] = " & iLanguageID, typConnection)
-			Dim dsContacts As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
-			Select Case typConnection.dbcConnector.DatasetIsEmpty(dsContacts)
+			Select Case CheckExist_SenderReceiver_ML(lSenderReceiverID, iLanguageID, typConnection)
 				Case DBConnector.clsDBConnector.eCheckValues.Invalid
 					typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
 					Return False

@@ -340,11 +340,10 @@ Public Class clsTransportCosting_GeneralFreight
                     ' Create a cost record
                     Dim typNewCost As cls_TMS_ConsignmentCost = Nothing
                     ' SaveCostingResult is called for every processed consignment, even when the
-                    ' cost is 0. A failed save sets -1, but the loop carries on with the remaining
-                    ' consignments.
+                    ' cost is 0. A failed save makes the result -1 after the loop, which carries on
+                    ' with the remaining consignments.
                     If SaveCostingResult(typCurrConsignemnt, _decContractorDeliveryCost, CostDetail.Subcontractor, SaveCostsPerConsignment, _typConnection,
                                          typNewCost) <> TrueFalseErrorType.Found Then
-                        CalculateCarrierCost = -1
                         bDeliverySaveFailed = True
                     End If
 
@@ -529,10 +528,9 @@ Public Class clsTransportCosting_GeneralFreight
 
                     Dim typNewCost As cls_TMS_ConsignmentCost = Nothing
                     ' Called for every processed consignment, even when the cost is 0. A failure
-                    ' sets -1 and the loop continues.
+                    ' makes the result -1 after the loop, which continues.
                     If SaveCostingResult(typCurrConsignemnt, decContractorFreightCost, CostDetail.OnForwarding, SaveCostsPerConsignment, _typConnection,
                                              typNewCost) <> TrueFalseErrorType.Found Then
-                        CalculateOnforwardingCost = -1
                         bOnforwardingSaveFailed = True
                     End If
 
