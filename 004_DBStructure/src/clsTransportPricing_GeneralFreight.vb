@@ -227,12 +227,12 @@ Partial Public Class clsTransportPricing_GeneralFreight
 				' The flag is reset before the dimension check, so it reflects this run only.
 				typCalcClsConsignment.DimensionsExceededFlag = YesNoType.No
 				Dim exceedsDimension As Long = CLng(clsParamVar.GetNumericValue(_typConnection, "CONSIGNMENT_IMPORT_EXCEPTION_TYPE", ReturnTypes.Code, "EXCEED_MAX_DIMENSIONS_EXCEPTION", ReturnTypes.ID, False, False))
-				For Each ch As cls_TMS_CNImportExceptions In typConsignment.ConsignmentExceptions
+				For Each ch As cls_TMS_CNImportExceptions In typCalcClsConsignment.ConsignmentExceptions
 					If ch.ConsignmentImportExceptionTypeID = exceedsDimension Then
 						' Removing an item breaks the For Each enumerator, so the loop must
 						' exit straight after the first removal. Only one matching exception
 						' is removed per run.
-						typConsignment.ConsignmentExceptions.Remove(ch)
+						typCalcClsConsignment.ConsignmentExceptions.Remove(ch)
 						Exit For
 					End If
 				Next
@@ -265,7 +265,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
 					' independent. With one code the lines are priced in place.
 					If _lstMainPricingCodes.Count > 1 Then
 						Dim lstLinesDuplicate As New List(Of cls_TMS_ConsignmentLine)
-						For Each line As cls_TMS_ConsignmentLine In lstCnLines
+						For Each line As cls_TMS_ConsignmentLine In lstDoc_Without_ManualPriceLines
 							lstLinesDuplicate.Add(DirectCast(line.Clone(), cls_TMS_ConsignmentLine))
 
 							Dim lastIndex = lstLinesDuplicate.Count - 1
@@ -321,19 +321,19 @@ Partial Public Class clsTransportPricing_GeneralFreight
 
 				' Average the charge quantity and charge rate for multiple main pricing codes for the same line
 				If _lstMainPricingCodes.Count > 1 Then
-					' Each per-code list was cloned from lstCnLines in the same order, so
+					' Each per-code list was cloned from lstDoc_Without_ManualPriceLines in the same order, so
 					' index i names the same line in every list. The merged result is written
 					' onto the original line objects. Example with two codes: quantities 10
 					' and 14 and totals 50 and 70 give LineTotal 120, ChargeQuantity 12 and
 					' ChargeRate 10.
-					For i As Integer = 0 To lstCnLines.Count - 1
+					For i As Integer = 0 To lstDoc_Without_ManualPriceLines.Count - 1
 						Dim dLineChargeQty As Decimal = 0
 						Dim decSumLineChargeRate As Decimal = 0
 
 						' bIsFirst clears the leading line's descriptions once, before the
 						' per-code texts are appended.
 						Dim bIsFirst As Boolean = True
-						Dim lineLeading As cls_TMS_ConsignmentLine = lstCnLines(i)
+						Dim lineLeading As cls_TMS_ConsignmentLine = lstDoc_Without_ManualPriceLines(i)
 						lineLeading.PricedOK = YesNoType.Yes
 						For Each key In htblLinesByPrcCode.Keys
 							Dim lineIterated As cls_TMS_ConsignmentLine = htblLinesByPrcCode(key)(i)
@@ -368,7 +368,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
 
 						lineLeading.LineTotal = System.Convert.ToDouble(decSumLineChargeRate)
 						' Keys.Count is not zero here. Every code is added once the lines are
-						' non-empty, because the clones come from lstCnLines.
+						' non-empty, because the clones come from lstDoc_Without_ManualPriceLines.
 						lineLeading.ChargeQuantity = dLineChargeQty / htblLinesByPrcCode.Keys.Count
 						If lineLeading.ChargeQuantity <> 0 Then
 							lineLeading.ChargeRate = lineLeading.LineTotal / lineLeading.ChargeQuantity
@@ -376,6 +376,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
 							lineLeading.ChargeRate = 0
 						End If
 					Next
+					typCalcClsConsignment.ConsignmentLines = lstDoc_Without_ManualPriceLines.ToArray
 				End If
 
 				SetConsignmentAggregateSubTotal(typCalcClsConsignment)
