@@ -65,8 +65,9 @@ Public Class clsTripPlanActLine
                     strSQL = GetSQL_Insert_TMS_TripPlanActLine(lstTripPlanActLines(i), lTimeZoneID, bDoNotConvertToUTC, typConnection)
                 End If
                 ' If a builder failed, strSQL holds the LogCriticalError call, so that call
-                ' runs in place of the save.
+                ' runs in place of the save and the line counts as failed.
                 bSuccess = typConnection.dbcConnector.ExecTransaction(strSQL)
+                If strSQL.StartsWith("EXEC LogCriticalError ") Then bSuccess = False
                 If Not bSuccess Then Exit For
             Next
             Return bSuccess
@@ -114,7 +115,7 @@ Public Class clsTripPlanActLine
                     strSQL &= ", " & typConnection.dbcConnector.Date2SQL(clsTimeZone.GetDateInUTC(.LineTime, lTimeZoneID, typConnection))
                 End If
                 strSQL &= ", " & typConnection.dbcConnector.Str2SQL(.Location)
-                strSQL &= ", " & CStr(.BreakLength)
+                strSQL &= ", " & .BreakLength.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 strSQL &= ", " & CStr(.BreakTypeID)
                 strSQL &= ", " & CStr(.CompliesFlag)
                 strSQL &= ", " & CStr(.CompCompliesFlag)
@@ -160,7 +161,7 @@ Public Class clsTripPlanActLine
                     strSQL &= ", [LineTime] = " & typConnection.dbcConnector.Date2SQL(clsTimeZone.GetDateInUTC(.LineTime, lTimeZoneID, typConnection))
                 End If
                 strSQL &= ", [Location] = " & typConnection.dbcConnector.Str2SQL(.Location)
-                strSQL &= ", [BreakLength] = " & CStr(.BreakLength)
+                strSQL &= ", [BreakLength] = " & .BreakLength.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 strSQL &= ", [BreakTypeID] = " & CStr(.BreakTypeID)
                 strSQL &= ", [CompliesFlag] = " & CStr(.CompliesFlag)
                 strSQL &= ", [CompCompliesFlag] = " & CStr(.CompCompliesFlag)
