@@ -100,6 +100,7 @@ Public Class clsTripPlanEstLine
     Public Shared Function SaveTripPlanEstLines(ByVal typTripPlan As cls_TMS_TripPlan, ByVal typConnection As IConnectionVars) As Boolean
 
         Dim bReturn As Boolean
+        Dim bIsTxnLocal As Boolean = False
         Dim strSQL As String
 
         Try
@@ -108,8 +109,12 @@ Public Class clsTripPlanEstLine
 
             strSQL = GetSQL_Delete_TMS_TripPlanEstLine(typTripPlan.ID, typConnection)
             ' Each statement goes through its own ExecTransaction call. The loop stops at the
-            ' first False and returns it, and nothing here undoes the delete or the lines already
-            ' inserted.
+            ' first False and returns it. The delete and the inserts run in one transaction (the
+            ' caller's, or one opened here), so a failure keeps the stored lines.
+            If Not typConnection.dbcConnector.IsInTransaction Then
+                bIsTxnLocal = typConnection.dbcConnector.BeginTransaction()
+                If bIsTxnLocal = False Then Return False
+            End If
             bReturn = typConnection.dbcConnector.ExecTransaction(strSQL)
 
             If bReturn = True Then
@@ -124,6 +129,8 @@ Public Class clsTripPlanEstLine
                     strSQL = GetSQL_Insert_TMS_TripPlanEstLine(typTripPlan.PlanLines(iRow), typTripPlan._DriverTimeZoneID, typConnection)
 
                     bReturn = typConnection.dbcConnector.ExecTransaction(strSQL)
+                    ' A failed builder returns the LogCriticalError call, so the line counts as failed.
+                    If strSQL.StartsWith("EXEC LogCriticalError ") Then bReturn = False
 
                     If bReturn = False Then Exit For
 
@@ -131,9 +138,16 @@ Public Class clsTripPlanEstLine
 
             End If
 
+            If bIsTxnLocal Then
+                If bReturn Then bReturn = typConnection.dbcConnector.CommitTransaction()
+                If bReturn = False Then typConnection.dbcConnector.RollbackTransaction()
+                bIsTxnLocal = False
+            End If
+
             Return bReturn
 
         Catch ex As Exception
+            If bIsTxnLocal Then typConnection.dbcConnector.RollbackTransaction()
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
             Return False
         End Try
@@ -146,7 +160,8 @@ Public Class clsTripPlanEstLine
 
     ''' <summary>
     ''' Builds one INSERT. ID is left out of the column list, so the table supplies it. LineTime and
-    ''' BreachTime are converted from lTimeZoneID to UTC. Numeric fields are appended as they stand.
+    ''' BreachTime are converted from lTimeZoneID to UTC. Numeric fields are appended as they stand,
+    ''' BreakLength in the invariant culture.
     ''' </summary>
     Public Shared Function GetSQL_Insert_TMS_TripPlanEstLine(ByVal typTMS_TripPlanEstLine As cls_TMS_TripPlanEstLine, ByVal lTimeZoneID As Long, ByVal typConnection As IConnectionVars) As String
 
@@ -174,7 +189,7 @@ Public Class clsTripPlanEstLine
                 strReturn &= "  " & typConnection.dbcConnector.Date2SQL(clsTimeZone.GetDateInUTC(.LineTime, lTimeZoneID, typConnection))
                 strReturn &= ", " & typConnection.dbcConnector.Str2SQL(.Location)
                 strReturn &= ", " & .BreakTypeID
-                strReturn &= ", " & .BreakLength
+                strReturn &= ", " & .BreakLength.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 strReturn &= ", " & .CompliesFlag
                 strReturn &= ", " & .CompCompliesFlag
                 strReturn &= ", " & .ReasonID
@@ -212,7 +227,7 @@ Public Class clsTripPlanEstLine
                 strReturn &= "  [LineTime] = " & typConnection.dbcConnector.Date2SQL(clsTimeZone.GetDateInUTC(.LineTime, lTimeZoneID, typConnection))
                 strReturn &= ", [Location] = " & typConnection.dbcConnector.Str2SQL(.Location)
                 strReturn &= ", [BreakTypeID] = " & .BreakTypeID
-                strReturn &= ", [BreakLength] = " & .BreakLength
+                strReturn &= ", [BreakLength] = " & .BreakLength.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 strReturn &= ", [CompliesFlag] = " & .CompliesFlag
                 strReturn &= ", [CompCompliesFlag] = " & .CompCompliesFlag
                 strReturn &= ", [ReasonID] = " & .ReasonID
