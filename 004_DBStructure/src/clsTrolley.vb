@@ -547,6 +547,8 @@ Public Class clsTrolley
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, Excep, MsgBoxStyle.Critical)
         End Try
 
+        Return (New cls_WMS_Trolley())
+
     End Function
 
     '--------------------------------------------------------------------------
@@ -740,6 +742,7 @@ Public Class clsTrolley
             End If
             typReturn.Success = bOK
         Catch Excep As Exception
+            typConnection.dbcConnector.RollbackTransaction()
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, Excep, MsgBoxStyle.Critical)
             typReturn.Message = Excep.Message
             typReturn.Success = False
