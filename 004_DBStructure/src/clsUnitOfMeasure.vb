@@ -148,13 +148,12 @@ Public Class clsUnitOfMeasure
 
                 Exit Function
             Else
-                If typUOMFrom.ConversionQty = 0 Then
+                If typUomTo.ConversionQty = 0 Then
                     ' Nothing converts to 0 for a Decimal return.
                     Return Nothing
                 Else
                     ' For example, 2 of a unit with factor 12 into a unit with factor 6 gives
-                    ' 2 * 12 / 6 = 4. A zero target factor raises a divide exception, which is
-                    ' reported and gives 0.
+                    ' 2 * 12 / 6 = 4. A zero target factor is caught above and gives 0.
                     decSOHQty = decQty_From * typUOMFrom.ConversionQty / typUomTo.ConversionQty
                 End If
             End If
