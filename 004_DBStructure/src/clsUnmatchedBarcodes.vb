@@ -280,6 +280,8 @@ Public Class clsUnmatchedBarcodes
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try
 
+        Return New cls_UnmatchedBarcodes
+
     End Function
 
     Public Shared Function GetUnmatchedBarcodesList(sSearchClause As String, typConnection As IConnectionVars) As List(Of cls_UnmatchedBarcodes)
