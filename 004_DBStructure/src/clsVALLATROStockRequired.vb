@@ -108,6 +108,7 @@ Public Class clsVALLATROStockRequired
 			Select Case typConnection.dbcConnector.DatasetIsEmpty(dstSOHUOM)
 				Case TrueFalseErrorType.ErrorOccurred
 					typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, vbCritical)
+					GoTo ErrorHandler
 
 				Case TrueFalseErrorType.False
 					lSOHUOMID = CType(dstSOHUOM.Tables.Item(0).Rows.Item(0).Item("SOH_UOMID"), Long)
@@ -241,7 +242,7 @@ ErrorHandler:
                                ' with the number of batches.
                                decPackQty = .Quantity * clsUnitOfMeasure.GetStockOnHandUOMQty(lParamtersUOMID, decQtyRequired, typConnection)
                            Else
-                               If bIsPortionFormula Then
+                               If bIsPortionFormula AndAlso dtvWastage.Count > 0 Then
                                    ' Portion ingredient amount: target amount over declared
                                    ' weight, times base quantity, times batches.
                                    decPackQty = ((decTargetAmount / CDec(typProdAltUOM.DeclaredWeight)) * decFormulaBaseQty) * decDefaultQuantity
@@ -311,6 +312,7 @@ ErrorHandler:
                                        typWH_Product.WIPQty -= CType(decPackQty, Double)
                                        If typWH_Product.WIPQty < 0.0 Then typWH_Product.WIPQty = 0.0
                                        decPackQty -= decOnOrderQty
+                                       If decPackQty < 0 Then decPackQty = 0
                                    End If
                                End If
 
