@@ -143,9 +143,9 @@ Public Class clsWMS_ReceiptTransaction
                 sSQL &= ", " & typConnection.dbcConnector.Date2SQL(.DocumentDate)
                 sSQL &= ", " & typConnection.dbcConnector.Date2SQL(.TransactionDate)
                 ' Takes the sign from the transaction's Qty and the size from the receipt's
-                ' SOHQty. For example, Qty -5 and SOHQty 12 give -1 * 12 = -12. Qty must be
-                ' nonzero for the sign to be defined.
-                sSQL &= ", " & .Qty / System.Math.Abs(.Qty) * System.Math.Abs(typBinReceipt.SOHQty)
+                ' SOHQty. For example, Qty -5 and SOHQty 12 give -1 * 12 = -12. A zero Qty
+                ' gives 0.
+                sSQL &= ", " & System.Math.Sign(.Qty) * System.Math.Abs(typBinReceipt.SOHQty)
                 sSQL &= ", " & .TransactionType
                 sSQL &= " ) " & vbNewLine
             End With
