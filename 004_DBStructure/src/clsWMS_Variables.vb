@@ -40,7 +40,8 @@ Public Class clsWMS_Variables
     ''' <summary>
     ''' Loads every lookup ID from the parameter tables. An exception is reported through
     ''' Err_Handler and not rethrown, so fields assigned before the failure keep their new values
-    ''' and the rest keep their old ones.
+    ''' and the rest keep their old ones, except that the customer-order PreInvoice ID is reset to
+    ''' 0 so that the next call loads everything again.
     ''' </summary>
     Public Shared Sub Initialise(ByVal typConnection As IConnectionVars)
         Dim dtvFinStatuses As DataView
@@ -171,6 +172,7 @@ Public Class clsWMS_Variables
         Catch Ex As Exception
             ' The caller is not told of a failure, so it carries on with whatever IDs were loaded
             ' before the error.
+            _lCustOrdFinStatusID_PreInvoice = 0
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, Ex, MsgBoxStyle.Critical)
         End Try
     End Sub
