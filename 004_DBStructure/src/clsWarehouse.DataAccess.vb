@@ -242,9 +242,8 @@ Public Class clsWarehouse
             End If
 
             If Not bWithinTxn Then
-                If bCont Then
-                    typConnection.dbcConnector.CommitTransaction()
-                Else
+                If bCont Then bCont = typConnection.dbcConnector.CommitTransaction()
+                If Not bCont Then
                     typConnection.dbcConnector.RollbackTransaction()
                     typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 End If
@@ -340,9 +339,8 @@ Public Class clsWarehouse
             If bCont Then bCont = clsWarehouseTargets.SaveWarehouseTargets(typWarehouse, typConnection)
 
             If Not bWithinTxn Then
-                If bCont Then
-                    typConnection.dbcConnector.CommitTransaction()
-                Else
+                If bCont Then bCont = typConnection.dbcConnector.CommitTransaction()
+                If Not bCont Then
                     typConnection.dbcConnector.RollbackTransaction()
                     typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 End If
@@ -421,15 +419,15 @@ Public Class clsWarehouse
             End If
 
             If Not bWIthinTxn Then
-                If bCont Then
-                    typConnection.dbcConnector.CommitTransaction()
-                Else
+                If bCont Then bCont = typConnection.dbcConnector.CommitTransaction()
+                If Not bCont Then
                     typConnection.dbcConnector.RollbackTransaction()
                     typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 End If
             End If
             Return bCont
         Catch ex As Exception
+            If Not bWIthinTxn Then typConnection.dbcConnector.RollbackTransaction()
             typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
             Return False
         End Try
@@ -1416,10 +1414,10 @@ Public Class clsWarehouse
         Dim sHideZeroLinesWhere As String = ""
         Try
             If chkHideZeroLines.Checked Then
-                If sWhere <> "" Then sHideZeroLinesWhere += " AND NOT "
+                If sWhere <> "" Then sHideZeroLinesWhere += " AND "
                 ' The caller's query must expose SOHQty, CommittedQty, OnOrderQty and
                 ' InTransitQty.
-                sHideZeroLinesWhere += " (SOHQty = 0 AND CommittedQty = 0 AND OnOrderQty = 0 AND InTransitQty = 0)  "
+                sHideZeroLinesWhere += " NOT (SOHQty = 0 AND CommittedQty = 0 AND OnOrderQty = 0 AND InTransitQty = 0)  "
             End If
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
