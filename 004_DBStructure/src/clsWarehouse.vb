@@ -32,6 +32,7 @@ Public Class clsWarehouseMainCosting
 
         Catch ex As Exception
             _typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            Throw
         End Try
 
     End Sub
