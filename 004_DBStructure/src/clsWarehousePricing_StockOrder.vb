@@ -440,10 +440,16 @@ NextEC:
             Next
 
             'Do auto populated fuel levy:
+            typStockOrder.SubTotal = decTotalLineTotal
             AddFuelLevyExtraCharge(typStockOrder)
 
-            ' decTotalExtraCharges was summed before the fuel levy step, so TotalExtraCharges and
-            ' tax here include only the charges priced in the loop above.
+            decTotalExtraCharges = 0.0
+            For Each typECAfterLevy As cls_StockOrderExtraCharges In typStockOrder.StockOrderExtraCharges
+                decTotalExtraCharges += typECAfterLevy.ChargeTotal
+            Next
+
+            ' decTotalExtraCharges is summed again after the fuel levy step, so TotalExtraCharges
+            ' and tax here include the levy charge.
             With typStockOrder
                 ' Tax is taken on the unrounded sums, then each figure is rounded on its own.
                 ' Worked example: (100 + 20) × 15 / 100 = 18.
