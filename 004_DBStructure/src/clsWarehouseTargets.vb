@@ -182,9 +182,9 @@ Public Class clsWarehouseTargets
                 sSQL &= " ( "
                 sSQL &= "  " & .WarehouseID
                 sSQL &= ", " & .TargetMonth
-                sSQL &= ", " & .AvgPerSale
-                sSQL &= ", " & .ItemsPerTxn
-                sSQL &= ", " & .StoreTarget
+                sSQL &= ", " & Convert.ToString(.AvgPerSale, Globalization.CultureInfo.InvariantCulture)
+                sSQL &= ", " & Convert.ToString(.ItemsPerTxn, Globalization.CultureInfo.InvariantCulture)
+                sSQL &= ", " & Convert.ToString(.StoreTarget, Globalization.CultureInfo.InvariantCulture)
                 sSQL &= " ) "
             End With
 
@@ -213,9 +213,9 @@ Public Class clsWarehouseTargets
                 sSQL &= " SET "
                 sSQL &= "  [WarehouseID] = " & .WarehouseID
                 sSQL &= ", [TargetMonth] = " & .TargetMonth
-                sSQL &= ", [AvgPerSale] = " & .AvgPerSale
-                sSQL &= ", [ItemsPerTxn] = " & .ItemsPerTxn
-                sSQL &= ", [StoreTarget] = " & .StoreTarget
+                sSQL &= ", [AvgPerSale] = " & Convert.ToString(.AvgPerSale, Globalization.CultureInfo.InvariantCulture)
+                sSQL &= ", [ItemsPerTxn] = " & Convert.ToString(.ItemsPerTxn, Globalization.CultureInfo.InvariantCulture)
+                sSQL &= ", [StoreTarget] = " & Convert.ToString(.StoreTarget, Globalization.CultureInfo.InvariantCulture)
                 sSQL &= " WHERE "
                 sSQL &= " [ID] "
                 sSQL &= " = "
