@@ -76,7 +76,7 @@ Public Class clsWebUser
 
       sSQL = SaveEmails(typWebUser, typConnection) & vbNewLine
 
-      sSQL = SaveWebUserDebtors(typWebUser, typConnection) & vbNewLine
+      sSQL &= SaveWebUserDebtors(typWebUser, typConnection) & vbNewLine
 
       sSQL &= GetSQL_Update_WebUser(typWebUser, typConnection)
 
@@ -127,7 +127,10 @@ Public Class clsWebUser
       bResult = typConnection.dbcConnector.ExecTransaction(sSQL)
 
       If bResult = True Then
-        typConnection.dbcConnector.CommitTransaction()
+        bResult = typConnection.dbcConnector.CommitTransaction
+      End If
+
+      If bResult = True Then
         Return True
       Else
         typConnection.dbcConnector.RollbackTransaction()
@@ -155,7 +158,7 @@ Public Class clsWebUser
       End If
 
       For Each item In typWebUser.WebConsignmentField
-        If typWebUser.ID > CLng(1) Then
+        If typWebUser.ID > CLng(0) Then
           item.WebUserID = typWebUser.ID
         Else
           ' On a new user, the key is taken from the batch variable set after the WebUser INSERT.
