@@ -28,6 +28,7 @@ Public Class clsWebUserDebtor
             Dim dtvWebUserDebtor As DataView = grdDataGrid.DataSource
 
             If Not dtvWebUserDebtor Is Nothing AndAlso dtvWebUserDebtor.Count > 0 Then
+                Dim lstStored As List(Of cls_WebUserDebtor) = lstWebUserDebtor.Where(Function(d) d.ID > 0).ToList()
                 lstWebUserDebtor.Clear()
 
                 For lIndex As Integer = 0 To dtvWebUserDebtor.Count - 1
@@ -38,6 +39,14 @@ Public Class clsWebUserDebtor
                     ' gets one entry per row.
                     If dtvWebUserDebtor(lIndex)("DebtorID") = 0 And dtvWebUserDebtor(lIndex)("DebtorNo").ToString.Trim = "" Then lstWebUserDebtor(lIndex)._IsDeleted = True
                 Next
+                ' Stored entries no longer in the grid are appended after the grid rows, marked
+                ' deleted, so saving removes them.
+                For Each typStored As cls_WebUserDebtor In lstStored
+                    If Not lstWebUserDebtor.Any(Function(x) x.ID = typStored.ID) Then
+                        typStored._IsDeleted = True
+                        lstWebUserDebtor.Add(typStored)
+                    End If
+                Next
             Else
                 ' An empty grid marks every loaded entry deleted and skips validation. Saving then
                 ' deletes every stored entry that has an ID above 0.
@@ -47,7 +56,7 @@ Public Class clsWebUserDebtor
             ' When only deleted entries remain, the list passes without the default-account
             ' checks.
             If lstWebUserDebtor.Where(Function(d) Not d._IsDeleted).Count = 0 Then Return True
-            ' The list holds one entry per grid row, deleted ones included, so row indexes in
+            ' The list starts with one entry per grid row, deleted ones included, so row indexes in
             ' ValidateDebtors still point at grid rows.
             Return ValidateDebtors(lstWebUserDebtor, typConnection)
 
@@ -162,8 +171,8 @@ Public Class clsWebUserDebtor
             sSQL &= GetSQL_Insert_WebUserDebtor(typWebUserDebtor, typConnection)
             sSQL &= "SET @WebUserDebtorID = @@IDENTITY " & vbNewLine
             blnOK = typConnection.dbcConnector.ExecTransaction(sSQL)
+            If blnOK Then blnOK = typConnection.dbcConnector.CommitTransaction()
             If blnOK Then
-                typConnection.dbcConnector.CommitTransaction()
                 Return True
             Else
                 typConnection.dbcConnector.RollbackTransaction()
