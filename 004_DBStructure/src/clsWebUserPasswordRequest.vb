@@ -223,10 +223,10 @@ Public Class clsWebUserPasswordRequest
 
             End With
         Catch ex As Exception
-            ' On failure the returned text is a call to LogCriticalError naming this method, so
-            ' the caller still gets a statement to execute and runs that instead of the insert.
-            strSQL = "EXEC LogCriticalError '" & System.Reflection.MethodBase.GetCurrentMethod().Name & "'"
+            ' On failure the error is reported and raised again, so the caller does not run
+            ' another statement in place of the insert.
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+            Throw
         End Try
 
         Return strSQL
@@ -255,10 +255,10 @@ Public Class clsWebUserPasswordRequest
 
             End With
         Catch ex As Exception
-            ' As with the insert, a failure returns a LogCriticalError call that the caller
-            ' executes in place of the update.
-            strSQL = "EXEC LogCriticalError '" & System.Reflection.MethodBase.GetCurrentMethod().Name & "'"
+            ' As with the insert, a failure is reported and raised again, so the caller does
+            ' not run another statement in place of the update.
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+            Throw
         End Try
 
         Return strSQL
@@ -381,6 +381,7 @@ Public Class clsWebUserPasswordRequest
             End If
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
+            Return New cls_WebUserPasswordRequest
         End Try
     End Function
 
