@@ -100,6 +100,8 @@ Public Class clsWidget
             End If
 
         Catch ex As Exception
+            blnReturn = False
+            typConnection.dbcConnector.RollbackTransaction()
             typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
         Return blnReturn
@@ -110,6 +112,7 @@ Public Class clsWidget
     ''' <param name="typConnection"></param>
     Public Shared Function InsertWidget(ByVal typWidget As cls_Widget, ByVal typConnection As IConnectionVars) As Boolean
         Dim blnReturn As Boolean = False
+        Dim lPrevID As Long = typWidget.ID
         Try
             Dim sSQL As String = ""
 
@@ -133,6 +136,7 @@ Public Class clsWidget
             End If
 
             If Not blnReturn Then
+                typWidget.ID = lPrevID
                 typConnection.dbcConnector.RollbackTransaction()
                 typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 typConnection.dbcConnector.ClearErrorException()
@@ -140,6 +144,9 @@ Public Class clsWidget
             End If
 
         Catch ex As Exception
+            blnReturn = False
+            typWidget.ID = lPrevID
+            typConnection.dbcConnector.RollbackTransaction()
             typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
         Return blnReturn
