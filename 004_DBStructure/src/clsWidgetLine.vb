@@ -73,6 +73,7 @@ Public Class clsWidgetLine
 
             ' When Lines is empty, this delete's result is the value returned.
             blnReturn = typConnection.dbcConnector.ExecTransaction(sSQL)
+            If Not blnReturn Then Return False
 
             For Each typWidgetLine In typWidget.Lines
 
@@ -92,6 +93,7 @@ Public Class clsWidgetLine
 
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
+            blnReturn = False
         End Try
 
         Return blnReturn
