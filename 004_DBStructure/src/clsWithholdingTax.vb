@@ -770,9 +770,10 @@ Public Class clsWithholdingTax
                         With _grdXtraGrid
                             .Item(.CurrentRowIndex, .ColIndex("TaxCode")) = clsTaxCode.Code
                         End With
+                        lID = .ID
+                        SetTaxDetailToGrid(lID, _grdXtraGrid)
+                        WithholdingTaxPaymentAmount_Changed(sender, e)
                     End If
-                    lID = .ID
-                    SetTaxDetailToGrid(lID, _grdXtraGrid)
                 End With
             End If
         Catch ex As Exception
@@ -838,6 +839,7 @@ Public Class clsWithholdingTax
 
                     lID = .ID
                     SetTaxDetailToGrid(lID, _grdXtraGrid)
+                    WithholdingTaxPaymentAmount_Changed(sender, e)
 
                 End With
             End If
