@@ -149,6 +149,11 @@ Public Class clsXtraGridToReport
             ' them position against it.
             _lPaperAvailableWidth = IIf(Landscape, 1044, 794)
 
+            If _typGridTitleFont IsNot Nothing Then _typGridTitleFont.Dispose()
+            If _typTableHeaderFont IsNot Nothing Then _typTableHeaderFont.Dispose()
+            If _typContentFont IsNot Nothing Then _typContentFont.Dispose()
+            If _typReport IsNot Nothing Then _typReport.Dispose()
+
             _typGridTitleFont = BuildFont(GridTitleFontName, GridTitleFontSize, GridTitleFontStyle)
             _typContentFont = BuildFont(ContentFontName, ContentFontSize, ContentFontStyle)
             _typTableHeaderFont = BuildFont(TableHeaderFontName, TableHeaderFontSize, TableHeaderFontStyle)
@@ -393,10 +398,10 @@ Public Class clsXtraGridToReport
                     .HeightF = IIf(bIsTableHeader, TableHeaderHeight, TableRowHeight)
                     .Font = If(bIsTableHeader, _typTableHeaderFont, _typContentFont)
 
-                    ' Only these three type names get the grid's display format and right
-                    ' alignment. Every other type is centred.
+                    ' Only these type names get the grid's display format and right alignment.
+                    ' Every other type is centred.
                     Select Case typColumn.ColumnType.Name.ToLower
-                        Case "integer", "long", "decimal"
+                        Case "integer", "long", "decimal", "int32", "int64"
                             .TextFormatString = "{0:" & typColumn.DisplayFormat.FormatString & "}"
                             .TextAlignment = TextAlignment.MiddleRight
                         Case Else
@@ -451,7 +456,9 @@ Public Class clsXtraGridToReport
     ''' <param name="sFontName"> Font Name </param>
     Private Function IsFontNameValid(ByVal sFontName As String) As Boolean
         ' The installed font families must match the name exactly.
-        Return (New Drawing.Text.InstalledFontCollection).Families.Select(Function(x) x.Name).Count(Function(x) x = sFontName) > 0
+        Using typFonts As New Drawing.Text.InstalledFontCollection
+            Return typFonts.Families.Select(Function(x) x.Name).Count(Function(x) x = sFontName) > 0
+        End Using
     End Function
 
     ''' <summary> Build Font to Be Used in Report </summary>
@@ -516,8 +523,8 @@ Public Class clsXtraGridToReport
         Dispose(True)
         GC.SuppressFinalize(Me)
 
-        ' The fonts and the report are owned by this class and are freed only here, because the
-        ' report's labels keep using these fonts until then.
+        ' The fonts and the report are owned by this class and are freed here or when the next
+        ' print rebuilds them, because the report's labels keep using these fonts until then.
         If _typGridTitleFont IsNot Nothing Then _typGridTitleFont.Dispose()
         If _typTableHeaderFont IsNot Nothing Then _typTableHeaderFont.Dispose()
         If _typContentFont IsNot Nothing Then _typContentFont.Dispose()
