@@ -1411,7 +1411,7 @@ Public Class cls_DataMap
                                     If sSQLWhereClause.Trim <> "" Then
                                         ' Remove Where From Where Clause if Exists
                                         If sSQLWhereClause.ToUpper.StartsWith("WHERE ") Then
-                                            sSQLWhereClause = sSQLWhereClause.Replace("WHERE", "AND")
+                                            sSQLWhereClause = "AND" & sSQLWhereClause.Substring(5)
                                         End If
                                         If sSQLWhereClause.ToUpper.StartsWith("AND ") = False Then
                                             sSQLWhereClause = "AND " & sSQLWhereClause.Trim
@@ -1630,6 +1630,7 @@ Public Class cls_DataMap
             For Each sSchemaLayoutEntry As String In arrSchemaLayoutEntries
                 Dim typMapField As New clsDataMapField
                 bIsReplace = False
+                typRepeatList = Nothing
                 sSchemaLayoutEntry = sSchemaLayoutEntry.Trim
                 If sSchemaLayoutEntry <> "" AndAlso sSchemaLayoutEntry.StartsWith("-") = False Then
 
@@ -2024,6 +2025,7 @@ Public Class cls_DataMap
                             clsCommonFunctions.DebugWriteline(sLongKeyFieldName & " saved to parentId list")
                         End Try
                         If typMapField Is Nothing Then typMapField = New clsDataMapField
+                        typMapField.DestinationFieldName = sLongKeyFieldName
                         typMapField.DestinationTable = sParentTable
                         typParentFieldList.Add(typMapField)
                     End If
@@ -2263,7 +2265,7 @@ Public Class cls_DataMap
 
 
                 dttable = dtsDataSet.Tables(values(0))
-                For i = 0 To values.Count
+                For i = 0 To values.Count - 1
 
                     If Not dttable.Columns.Contains(i) Then
                         dttable.Columns.Add(New DataColumn With {.ColumnName = i})
@@ -2279,6 +2281,7 @@ Public Class cls_DataMap
                     dtr(i) = values(i)
 
                 Next
+                dttable.Rows.Add(dtr)
 
             Next
 
@@ -2314,8 +2317,8 @@ Public Class cls_DataMap
 
             Dim sSourceDetailRowsString = File.ReadAllText(sIncomingFileAndPath)
             ' find "string&comma value" and convert comma in string to a &delimiter; string
-            Dim myregex As New Regex("""(.*?)\" & SegmentDelimitors(0) & """")
-            sSourceDetailRowsString = myregex.Replace(sSourceDetailRowsString, "$1" & DELIMITER_STRING)
+            Dim myregex As New Regex("""([^""\r\n]*)""")
+            sSourceDetailRowsString = myregex.Replace(sSourceDetailRowsString, Function(m As Match) m.Groups(1).Value.Replace(SegmentDelimitors(0), DELIMITER_STRING))
             'now get a line for each file line.
             Dim sSourceDetailRows() As String = sSourceDetailRowsString.ToString.Split(sCarriageReturn)
 
@@ -2418,7 +2421,7 @@ Public Class cls_DataMap
                             If sWhereClause.Trim <> "" Then
                                 ' Remove Where From Where Clause if Exists
                                 If sWhereClause.ToUpper.StartsWith("WHERE ") Then
-                                    sWhereClause = sWhereClause.Replace("WHERE", "AND")
+                                    sWhereClause = "AND" & sWhereClause.Substring(5)
                                 End If
                                 If sWhereClause.ToUpper.StartsWith("AND ") = False Then
                                     sWhereClause = "AND " & sWhereClause.Trim
@@ -2742,6 +2745,7 @@ Public Class cls_DataMap
             sFileAndPath = EnsureUniqueFile(sFileAndPath)
             If sFileFormat = "EDIFACT" Then
                 Dim dtsOutput As DataSet = GetEDIFactDataset(typConnection, typDataMapDef, dsDestination, dsSource)
+                If dtsOutput Is Nothing Then Return False
                 Return WriteDatasetAsEDIFACT(dtsOutput, sFileAndPath, "'")
             Else
                 ' sFileAndPath is ByRef, so the caller receives the final unique name.
@@ -2946,10 +2950,11 @@ Public Class cls_DataMap
     ''' separate files.
     ''' </summary>
     Public Function WriteDatasetAsEDIFACT(dtsDataset As DataSet, sFileAndPAthInitial As String, Optional sEndOfRecord As String = "'") As Boolean
+        Dim writer As StreamWriter = Nothing
         Try
 
 
-            Dim writer = New StreamWriter(sFileAndPAthInitial)
+            writer = New StreamWriter(sFileAndPAthInitial)
             Dim sBuild As String = ""
             Dim sField1 As String = ""
             Dim sTrailer = "#EndOfFile"
@@ -3012,6 +3017,8 @@ Public Class cls_DataMap
             Return True
         Catch ex As Exception
             Throw New Exception("WriteDatasetAsEDIFACT " & ex.Message)
+        Finally
+            If writer IsNot Nothing Then writer.Close()
         End Try
 
     End Function
@@ -3166,8 +3173,8 @@ Public Class cls_DataMap
         Try
             If bAllOK Then
                 ' MoveFile reports failures through its return value and Err_Handler rather than
-                ' throwing, and that value is not used here, so this returns True.
-                MoveFile(typConnection, sProcessingFolder, sSaveFolder, sFile, sFile)
+                ' throwing, so that value is returned here.
+                bResult = MoveFile(typConnection, sProcessingFolder, sSaveFolder, sFile, sFile)
             Else
                 MoveFile(typConnection, sProcessingFolder, sErrorFolder, sFile, sFile)
             End If
