@@ -70,8 +70,9 @@ Public Class cls_MELNEREX_Builder
     <cls_Sync.Field(Sync:=False)> Default Public ReadOnly Property SQLString(ByVal bIncludeWhere As Boolean, ByVal bIncludeOrder As Boolean, Optional ByVal iTopRows As Integer = 0, Optional ByVal IncludeNaturalDisplayOrder As Boolean = False, Optional bDontWrapInSelectTop As Boolean = False, Optional ByVal bSelectTotals As Boolean = False) As String
         Get
             Dim ICSSQL As String = GenerateSQLSelect(iTopRows, IncludeNaturalDisplayOrder, bDontWrapInSelectTop, bIncludeWhere, bSelectTotals)
-            ' The ORDER BY goes after whatever the select step returned, outside any wrapper.
-            If bIncludeOrder Then ICSSQL &= ControlChars.NewLine & GenerateSQLSortBy()
+            ' The ORDER BY goes after whatever the select step returned, outside any wrapper,
+            ' unless the manual SQL path has already appended it with the filter.
+            If bIncludeOrder AndAlso Not (UseManualSQLString = YesNoType.Yes AndAlso bIncludeWhere AndAlso Not bSelectTotals) Then ICSSQL &= ControlChars.NewLine & GenerateSQLSortBy()
 
             Return ICSSQL
         End Get
@@ -264,7 +265,7 @@ Public Class cls_MELNEREX_Builder
                     ' "WITH x AS (SELECT a FROM t) SELECT a FROM x" the first SELECT is
                     ' skipped, so the wrapper goes in before the second and the WITH clause
                     ' stays outside the derived table.
-                    sFirstFew = sSQL.Substring(lIndex - 3, 3)
+                    sFirstFew = sSQL.Substring(Math.Max(lIndex - 3, 0), Math.Min(lIndex, 3))
                     If sFirstFew.Contains("(") Or sFirstFew.Contains("=") Then
                         'This is not a select statement, look for another select
                         lIndex += 1
@@ -501,7 +502,7 @@ Public Class cls_MELNEREX_Builder
                     If obj.FieldAlias.ToLower = typFieldToCheck.FieldAlias.ToLower Then
                         iIncrement = iIncrement + 1
                         typFieldToCheck.FieldAlias = typFieldToCheck.FieldAlias & iIncrement.ToString
-                        CheckFieldAliasIsValid(obj, iIncrement)
+                        CheckFieldAliasIsValid(typFieldToCheck, iIncrement)
                     End If
                 End If
             Next
@@ -792,7 +793,7 @@ Public Class cls_MELNEREX_Builder
 
             'Remove any fields that use this view
             For i As Integer = Fields.Count - 1 To 0 Step -1
-                If Fields(i)._ParentObject.Equals(typViewToRemove) Then
+                If Fields(i)._ParentObject IsNot Nothing AndAlso Fields(i)._ParentObject.Equals(typViewToRemove) Then
                     Fields.Remove(Fields(i))
                 End If
             Next
