@@ -237,7 +237,7 @@ Public Class cls_MELNEREX_Report
         Get
             ' Both tokens use local time, for example 20240131 and 143005. Now is read once
             ' per token, so the two parts come from separate readings.
-            Return Me.ExportFileName.Replace(cls_MELNEREX_Report._ExportFilenameVariableDate, Format(Now, "yyyyMMdd")).Replace(cls_MELNEREX_Report._ExportFilenameVariableTime, Format(Now, "HHmmss"))
+            Return If(Me.ExportFileName, "").Replace(cls_MELNEREX_Report._ExportFilenameVariableDate, Format(Now, "yyyyMMdd")).Replace(cls_MELNEREX_Report._ExportFilenameVariableTime, Format(Now, "HHmmss"))
         End Get
 
     End Property
@@ -635,6 +635,7 @@ Public Class cls_MELNEREX_Report
                     ' * also returns the _lantaviaOrderByForPaging column.
                     sbTopSQL.Append(") AS DBGridLines WHERE _lantaviaOrderByForPaging BETWEEN " & ((iPageNumber - 1) * iTopRows) + 1)
                     sbTopSQL.Append(" AND " & iPageNumber * iTopRows)
+                    sbTopSQL.Append(" ORDER BY _lantaviaOrderByForPaging")
 
                 Else
                     ' GenerateOrderBy must return a complete ORDER BY clause or "", since it
