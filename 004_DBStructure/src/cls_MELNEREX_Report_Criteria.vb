@@ -173,9 +173,9 @@ Public Class cls_MELNEREX_Report_Criteria
                 Case enumSearchType.DateIsIn, enumSearchType.DateIsNotIn
                     Dim tmpSearchString As String = String.Empty
                     For Each tmpDate As String In SearchString.Split(",").ToList
-                        If tmpSearchString <> "" Then tmpSearchString &= ","
                         Dim tmpNewDate As Date
                         If Date.TryParse(tmpDate, tmpNewDate) Then
+                            If tmpSearchString <> "" Then tmpSearchString &= ","
                             tmpSearchString &= _typConnection.dbcConnector.Date2SQL(tmpNewDate)
                         End If
                     Next
@@ -307,7 +307,7 @@ Public Class cls_MELNEREX_Report_Criteria
 
                 Select Case SearchTypeEnum
                     Case enumSearchType.NumberRangeIsBetween
-                        tmpReturn = " ([" & FieldAlias & "] < " & RangeTo & " AND [" & FieldAlias & "] > " & RangeFrom & ") "
+                        tmpReturn = " ([" & FieldAlias & "] <= " & RangeTo & " AND [" & FieldAlias & "] >= " & RangeFrom & ") "
 
                     Case enumSearchType.NumberRangeIsNotBetween
                         tmpReturn = " ([" & FieldAlias & "] > " & RangeTo & " OR [" & FieldAlias & "] < " & RangeFrom & ") "
