@@ -339,7 +339,7 @@ skipAlreadyRunning:
     End Function
 
     ''' <summary>
-    ''' Returns the file name. An exception returns "" instead. The output type is read from config
+    ''' Returns the file name. An exception or a document that fails to build returns "" instead. The output type is read from config
     ''' by its description.
     ''' </summary>
     Private Function DeployOutputFileReport(typReport As cls_MELNEREX_Report) As String
@@ -380,10 +380,12 @@ skipAlreadyRunning:
 
                 If bHasDownloaded = True Then
                     ' File.Create overwrites an existing file with the same name.
-                    Dim outPutFile As System.IO.Stream = File.Create(exportFilePathWithFilename)
-                    memsOutputFile.WriteTo(outPutFile)
-                    memsOutputFile.Close()
-                    outPutFile.Close()
+                    Using outPutFile As System.IO.Stream = File.Create(exportFilePathWithFilename)
+                        memsOutputFile.WriteTo(outPutFile)
+                        memsOutputFile.Close()
+                    End Using
+                Else
+                    Return ""
                 End If
 
             End If
