@@ -41,7 +41,7 @@ Public Class cls_POSStocktake
         End Get
         Set(ByVal Value As Long)
             _lStocktakeStatusID = Value
-            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("StatusID"))
+            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("StocktakeStatusID"))
         End Set
     End Property
     <Bindable(True)> Public ReadOnly Property CanPrintCountSheets() As Boolean
