@@ -210,7 +210,7 @@ Public Class cls_ParamSync
             Next
 
             If dteProcessStartTime.Year > 1 Then
-                sbFieldList.AppendLine("CAST('" & dteProcessStartTime.ToString("yyyy-MM-dd hh:mm:ss tt zzz") & "' AS DateTimeOffset) AS ProcessStartTime,")
+                sbFieldList.AppendLine("CAST('" & dteProcessStartTime.ToString("yyyy-MM-dd HH:mm:ss zzz", System.Globalization.CultureInfo.InvariantCulture) & "' AS DateTimeOffset) AS ProcessStartTime,")
             End If
 
             sbFieldList.Remove(sbFieldList.Length - Environment.NewLine.Length - 1, Environment.NewLine.Length)
@@ -233,7 +233,7 @@ Public Class cls_ParamSync
             'Sync from last Sync Date
             If lastSyncDate <> Nothing Then
                 If sbWhere.Length > 0 Then : sbWhere.AppendLine("AND") : End If
-                sbWhere.AppendFormat("[" & syncConfig.SyncConfigClassAttributes.Name & "].UpdateDateTimeOffset >= DATEADD(s,1,CONVERT(datetimeoffset,'{0}'))" & vbNewLine, lastSyncDate.ToString("yyyy-MM-dd hh:mm:ss tt zzz"))
+                sbWhere.AppendFormat("[" & syncConfig.SyncConfigClassAttributes.Name & "].UpdateDateTimeOffset >= DATEADD(s,1,CONVERT(datetimeoffset,'{0}'))" & vbNewLine, lastSyncDate.ToString("yyyy-MM-dd HH:mm:ss zzz", System.Globalization.CultureInfo.InvariantCulture))
             End If
 
             sbFieldList.AppendLine(" WHERE ")
@@ -306,17 +306,17 @@ Public Class cls_ParamSync
                                         strTableName = r("TableName")
                                     End If
 
-                                    sbInsertSQL.AppendLine(" ( SELECT ID FROM [" & strTableName & "] WHERE GUID = " & typConnection.dbcConnector.Str2SQL(strGUId) & "),")
+                                    sbInsertSQL.Append(" ( SELECT ID FROM [" & strTableName & "] WHERE GUID = " & typConnection.dbcConnector.Str2SQL(strGUId) & "),")
                                 Else
-                                    sbInsertSQL.AppendLine(" 0,")
+                                    sbInsertSQL.Append(" 0,")
                                 End If
                             Else
-                                sbInsertSQL.AppendLine(Num2SQL(row.Item(classfield.Name)) & " ,")
+                                sbInsertSQL.Append(Num2SQL(row.Item(classfield.Name)) & " ,")
                             End If
                         Else
                             If act.GUIDLookup = False Then
                                 Select Case classfield.FieldType
-                                    Case GetType(Int64), GetType(Int32), GetType(Double)
+                                    Case GetType(Int64), GetType(Int32), GetType(Double), GetType(Boolean), GetType(Decimal)
                                         sbInsertSQL.Append(Num2SQL(row.Item(classfield.Name)) & ",")
                                     Case GetType(String)
                                         sbInsertSQL.Append(typConnection.dbcConnector.Str2SQL(row.Item(classfield.Name)) & ",")
@@ -328,7 +328,7 @@ Public Class cls_ParamSync
                                         sbInsertSQL.Append(typConnection.dbcConnector.Str2SQL(row.Item(classfield.Name)) & ",")
                                 End Select
                             Else
-                                sbInsertSQL.Append(" (SELECT GUID FROM " & act.GUIDLookupTable & " WHERE GUID = " & typConnection.dbcConnector.Str2SQL(row.Item(classfield.Name)) & "),")
+                                sbInsertSQL.Append(" (SELECT ID FROM " & act.GUIDLookupTable & " WHERE GUID = " & typConnection.dbcConnector.Str2SQL(row.Item(act.GUIDLookupTable.ToString.Trim & "GUID")) & "),")
                             End If
                         End If
                     End If
