@@ -146,8 +146,8 @@ Public Class clsStockTransaction
                 .Serial_Batch = drDataRow("Serial_Batch").ToString
                 .GradeID = drDataRow("GradeID")
                 .Qty = drDataRow("Qty")
-                .DocDateOpenBalQty = drDataRow("DocDateOpenBalQty")
-                .TxnDateOpenBalQty = drDataRow("TxnDateOpenBalQty")
+                If tblTable.Columns.Contains("DocDateOpenBalQty") Then .DocDateOpenBalQty = drDataRow("DocDateOpenBalQty")
+                If tblTable.Columns.Contains("TxnDateOpenBalQty") Then .TxnDateOpenBalQty = drDataRow("TxnDateOpenBalQty")
 
                 ' A NULL date leaves the property as it was on the new object.
                 If IsDBNull(drDataRow("TransactionDate")) = False Then .TransactionDate = drDataRow("TransactionDate")
@@ -156,7 +156,7 @@ Public Class clsStockTransaction
                 .UserID = drDataRow("UserID")
                 .ReasonID = drDataRow("ReasonID")
                 .ManualReason = drDataRow("ManualReason").ToString
-                .Reference = drDataRow("Reference").ToString
+                If tblTable.Columns.Contains("Reference") Then .Reference = drDataRow("Reference").ToString
                 .UOMID = drDataRow("UOMID")
                 .TransactionQty = drDataRow("TransactionQty")
                 If IsDBNull(drDataRow("DocumentDate")) = False Then .DocumentDate = drDataRow("DocumentDate")
