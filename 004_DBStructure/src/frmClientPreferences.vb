@@ -313,7 +313,7 @@ Public Class frmClientPreferences
                     .Height = pnlOuter.Height - 2
                     .BackColor = clrBackColour
                     pnlOuter.Controls.Add(pnlInner)
-                    pnlOuter.Name = "pnlInner"
+                    pnlInner.Name = "pnlInner"
                 End With
                 If pnlOuter.Right > lMaxRight Then
                     lMaxRight = pnlOuter.Right
@@ -583,6 +583,7 @@ Public Class frmClientPreferences
             Dim frmInfo As New frmClientPreferencesDetailsPopup
             frmInfo.txtMessage.Text = strMessage
             frmInfo.ShowDialog()
+            frmInfo.Dispose()
         Catch ex As Exception
             _typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
         End Try
