@@ -360,7 +360,7 @@ Public Class frmClientPreferencesUser
                 pnlBorder.Height = pnlPanel.Height - 2
                 pnlBorder.BackColor = BGround
                 pnlPanel.Controls.Add(pnlBorder)
-                pnlPanel.Name = "pnlInner"
+                pnlBorder.Name = "pnlInner"
 
                 If pnlPanel.Right > iMaxControlWidth Then iMaxControlWidth = pnlPanel.Right
 
@@ -668,6 +668,7 @@ Public Class frmClientPreferencesUser
             Dim frmDetailsPopup As New frmClientPreferencesDetailsPopup
             frmDetailsPopup.txtMessage.Text = sDetails
             frmDetailsPopup.ShowDialog()
+            frmDetailsPopup.Dispose()
 
         Catch Exp As Exception
             _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, Exp)
