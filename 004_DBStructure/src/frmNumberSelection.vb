@@ -171,8 +171,10 @@ Public Class frmNumberSelection
     ''' </summary>
     Private Function ValidateNumber() As Boolean
         Try
-            ' Val reads leading digits only, so "12abc" gives 12 and an empty box gives 0.
-            Dim dEntered As Double = Val(Me.txtNumber.Text)
+            ' A number in the current culture's format is read first; otherwise Val reads leading
+            ' digits only, so "12abc" gives 12 and an empty box gives 0.
+            Dim dEntered As Double
+            If Not Double.TryParse(Me.txtNumber.Text, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.CurrentCulture, dEntered) Then dEntered = Val(Me.txtNumber.Text)
             If _bMinimumSet Then
                 If dEntered < _dMinimum Then
                     _typConnection.chlHandler.MLMsg_Handler("stdNumberInvalid", MsgBoxStyle.Exclamation)
