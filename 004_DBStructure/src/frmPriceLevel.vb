@@ -144,9 +144,9 @@ Public Class frmPriceLevel
             ' stays editable.
             Dim bIsDefaultValue As Boolean = Val(typGrid.Item(iRow, typGrid.ColIndex("IsDefault")).ToString) > 0 Or iRow >= _iMaxPriceLevel
 
-            ' This is always True here, so MarkUpPercent stays editable on every focused row,
-            ' including locked default rows.
-            SetGridColumnsReadOnly(bIsDefaultValue, True)
+            ' Only the first row passes True, so MarkUpPercent stays editable there even when
+            ' that row is locked.
+            SetGridColumnsReadOnly(bIsDefaultValue, iRow = 0)
 
             ' After a code is typed into the trailing blank row, this adds the next blank row.
             AddNewPriceLevelLine()
