@@ -108,7 +108,7 @@ Public Class frmPricingMethodPriority
         Try
             SetTableStyle()
             LoadPricingMethodPriorityToGrid()
-            ' Row count at load, used to tell loaded rows from added ones. It is not recomputed
+            ' Row count at load, used to tell loaded rows from added ones. It is recomputed
             ' after the reload that follows a save.
             _iMaxPricingMethodPriority = CType(grdPricingMethodPriority.DataSource, DataView).Count
         Catch ex As Exception
@@ -221,6 +221,7 @@ Public Class frmPricingMethodPriority
                 If clsPricingMethodPriority.SavePricingMethodPrioritys(_typPricingMethodPriority, _typConnection) Then
                     ' Reloading shows the stored values in the grid.
                     LoadPricingMethodPriorityToGrid()
+                    _iMaxPricingMethodPriority = CType(grdPricingMethodPriority.DataSource, DataView).Count
                     _typConnection.chlHandler.MLMsg_Handler("stdSaved", MsgBoxStyle.Information)
                 End If
             End If
