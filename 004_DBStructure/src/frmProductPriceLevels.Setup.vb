@@ -272,9 +272,9 @@ Partial Public Class frmProductPriceLevels
 
             'Defaultdiscount column must be gray when the line is not selected
             typStyleFormat = New DevExpress.XtraGrid.StyleFormatCondition(DevExpress.XtraGrid.FormatConditionEnum.Expression)
-            ' This grays the cell unless the row is selected and its value is negative. The rules
+            ' This grays the cell when the row is not selected. The rules
             ' added below handle the highlighted cases.
-            typStyleFormat.Expression = "[DefaultDiscount] >= 0 OR [Selected] <> 1"
+            typStyleFormat.Expression = "[Selected] <> 1"
             typStyleFormat.ApplyToRow = False
             typStyleFormat.Column = gdvPriceLevelSelect.Columns("DefaultDiscount")
             typStyleFormat.Appearance.ForeColor = System.Drawing.Color.LightGray
@@ -282,7 +282,7 @@ Partial Public Class frmProductPriceLevels
 
             'MarkUpPercent column must be gray when the line is not selected
             typStyleFormat = New DevExpress.XtraGrid.StyleFormatCondition(DevExpress.XtraGrid.FormatConditionEnum.Expression)
-            typStyleFormat.Expression = "[MarkUpPercent] >= 0 OR [Selected] <> 1"
+            typStyleFormat.Expression = "[Selected] <> 1"
             typStyleFormat.ApplyToRow = False
             typStyleFormat.Column = gdvPriceLevelSelect.Columns("MarkUpPercent")
             typStyleFormat.Appearance.ForeColor = System.Drawing.Color.LightGray
