@@ -292,8 +292,8 @@ Partial Public Class frmProductPriceLevels
     Private Sub txtProduct_ID_Changed(sender As Object, e As EventArgs) Handles txtProduct.ID_Changed, txtProductStyle.ID_Changed
         Try
             ' Choosing a product, or a product style, lists its rows immediately. Without a
-            ' product only ShowFinger is called, and the list waits until it is requested.
-            If txtProduct.ID > 0 Then
+            ' product or style only ShowFinger is called, and the list waits until it is requested.
+            If txtProduct.ID > 0 OrElse txtProductStyle.ID > 0 Then
                 ListData()
             Else
                 ShowFinger()
