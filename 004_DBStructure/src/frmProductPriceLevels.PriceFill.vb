@@ -209,9 +209,12 @@ Partial Public Class frmProductPriceLevels
                 ' with "." at position 3, so the unit is 1/10^(5-3) = 0.01. With no "." the unit
                 ' is 1. This runs after Math.Round, so the digit used is the one left by the
                 ' chosen number of decimals.
-                lNoOfDigit = decAmount.ToString.Length
-                RoundingCentsVal = Val(decAmount.ToString.Substring(lNoOfDigit - 1))
-                Dim iNoChars As Decimal = InStrRev(decAmount.ToString, ".")
+                Dim intDecimals As Integer = 2
+                If cmbRoundToNoOfDecimal.SelectedIndex >= 0 Then intDecimals = cmbRoundToNoOfDecimal.SelectedIndex
+                Dim strAmount As String = decAmount.ToString("F" & intDecimals)
+                lNoOfDigit = strAmount.Length
+                RoundingCentsVal = Val(strAmount.Substring(lNoOfDigit - 1))
+                Dim iNoChars As Decimal = InStrRev(strAmount, ".")
                 If iNoChars > 0 Then
                     iNoChars = 1 / (10 ^ (lNoOfDigit - iNoChars))
                 Else
@@ -221,7 +224,7 @@ Partial Public Class frmProductPriceLevels
                 With _typRounding(RoundingCentsVal)
                     If .DirectionID = _typRoundingDirectionVar._lRoundingDirectionID_Up Then
                         Select Case .NearestValue
-                            Case Is <= RoundingCentsVal
+                            Case Is < RoundingCentsVal
                                 ' Up to the next ending above the digit. For 12.37 with ending 5:
                                 ' (10 + 5 - 7) * 0.01 = 0.08, giving 12.45.
                                 GetCustomisedRoundingResult = decAmount + (((10 + (.NearestValue - RoundingCentsVal))) * iNoChars)
@@ -231,7 +234,7 @@ Partial Public Class frmProductPriceLevels
                         End Select
                     ElseIf .DirectionID = _typRoundingDirectionVar._lRoundingDirectionID_Down Then
                         Select Case .NearestValue
-                            Case Is >= RoundingCentsVal
+                            Case Is > RoundingCentsVal
                                 ' Down past the ten below. For 12.33 with ending 9: (10 - (9 - 3))
                                 ' * 0.01 = 0.04, giving 12.29.
                                 GetCustomisedRoundingResult = decAmount - (((10 - (.NearestValue - RoundingCentsVal))) * iNoChars)
