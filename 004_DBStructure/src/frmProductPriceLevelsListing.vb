@@ -90,6 +90,7 @@ Partial Public Class frmProductPriceLevelsListing
         Set(ByVal Value As Long)
             txtUOM.ID = Value
             ' Runs even for ID 0, unlike ProductID.
+            InitialiseTextBoxes()
             txtUOM.PopulateDetails(0)
         End Set
 
