@@ -88,9 +88,9 @@ Partial Public Class frmPromotionPrice
                         ' change which rows the grid shows.
                         dtAltProducts = New DataView(dtAltProducts.Table)
 
-                        ' Only lines that carry a product or a product group count. A grid
-                        ' holding only the trailing blank line is cleared without asking.
-                        dtAltProducts.RowFilter = "ProductID > 0 OR ProductGroupID > 0"
+                        ' Only lines that carry a product, a product group or a style count. A
+                        ' grid holding only the trailing blank line is cleared without asking.
+                        dtAltProducts.RowFilter = "ProductID > 0 OR ProductGroupID > 0 OR ProductStyleID > 0"
                         If dtAltProducts.Count > 0 Then
                             If _typConnection.chlHandler.MLMsg_Handler("frmPromotionPrice_6", MsgBoxStyle.Question + MsgBoxStyle.YesNo) = MsgBoxResult.No Then
                                 clsCommonFunctions.SetRadioButtonValue(rdoMultiSupply, True, _typConnection)
@@ -402,12 +402,13 @@ Partial Public Class frmPromotionPrice
     Private Sub LoadAltUOMDets(ByVal bAlwaysBrowse As Boolean)
         Try
             Dim dt As DataView = CType(grdDiscountProducts.DataSource, DataView)
-            Dim lngProductID As Long = CLng(dt(grdDiscountProducts.CurrentRowIndex)("ProductID"))
-            Dim lngProductGroupID As Long = CLng(dt(grdDiscountProducts.CurrentRowIndex)("ProductGroupID"))
+            Dim lngProductID As Long = CLng(Val(dt(grdDiscountProducts.CurrentRowIndex)("ProductID").ToString))
+            Dim lngProductGroupID As Long = CLng(Val(dt(grdDiscountProducts.CurrentRowIndex)("ProductGroupID").ToString))
+            Dim lngProductStyleID As Long = CLng(Val(dt(grdDiscountProducts.CurrentRowIndex)("ProductStyleID").ToString))
 
-            ' A UOM can only be picked from the units of a product or a group, so lines with
-            ' neither are skipped.
-            If lngProductID = 0 And lngProductGroupID = 0 Then Exit Sub
+            ' A UOM can only be picked from the units of a product, a group or a style, so lines
+            ' with none of them are skipped.
+            If lngProductID = 0 And lngProductGroupID = 0 And lngProductStyleID = 0 Then Exit Sub
 
             _txtBrowseBox.Text = gdvDiscountProducts.GetFocusedRowCellValue("UOMCode").ToString
 
@@ -420,6 +421,10 @@ Partial Public Class frmPromotionPrice
                 _txtBrowseBox.SearchCondition("ProductID") = lngProductID
                 _txtBrowseBox.SearchField1Value = ""
                 _txtBrowseBox.SearchField2Value = ""
+            ElseIf lngProductStyleID > 0 Then
+                _txtBrowseBox.MenuName = "mnuProductStyleUOM_Listbox"
+                _txtBrowseBox.SearchField1Value = CStr(lngProductStyleID)
+                _txtBrowseBox.SearchField2Value = CStr(-1)
             Else
                 _txtBrowseBox.MenuName = "mnuProductGroupUOM_Listbox"
                 _txtBrowseBox.SearchField1Value = CStr(lngProductGroupID)
@@ -491,8 +496,8 @@ Partial Public Class frmPromotionPrice
     Private Sub LoadAltProductStyleDets(ByVal bAlwaysBrowse As Boolean)
         Try
             Dim dt As DataView = CType(grdDiscountProducts.DataSource, DataView)
-            ' A line with a product gets a warning and its style code is blanked.
-            If Val(dt(grdDiscountProducts.CurrentRowIndex)("ProductID").ToString) > 0 Then
+            ' A line with a product or a product group gets a warning and its style code is blanked.
+            If Val(dt(grdDiscountProducts.CurrentRowIndex)("ProductID").ToString) > 0 Or Val(dt(grdDiscountProducts.CurrentRowIndex)("ProductGroupID").ToString) > 0 Then
                 _typConnection.chlHandler.MLMsg_Handler("frmPromotionPrice_12", MsgBoxStyle.Exclamation)
                 dt(grdDiscountProducts.CurrentRowIndex)("ProductStyleCode") = ""
                 Exit Sub
