@@ -581,9 +581,9 @@ Partial Public Class frmPromotionPrice
 			lProductID = CType(dvProduct(grdProducts.CurrentRowIndex)("ProductID"), Long)
 			lProductGroupID = CType(dvProduct(grdProducts.CurrentRowIndex)("ProductGroupID"), Long)
 			lProductStyleID = CType(dvProduct(grdProducts.CurrentRowIndex)("ProductStyleID"), Long)
-			' The unit lookup only runs when the row already has a product or product group ID.
-			' Otherwise the row is left as it is.
-			If lProductID = 0 And lProductGroupID = 0 Then Exit Sub
+			' The unit lookup only runs when the row already has a product, product group or
+			' product style ID. Otherwise the row is left as it is.
+			If lProductID = 0 And lProductGroupID = 0 And lProductStyleID = 0 Then Exit Sub
 
 			_txtBrowseBox.Text = gdvProducts.GetFocusedRowCellValue("UOMCode").ToString
 			_txtBrowseBox.ParamName = ""
