@@ -42,7 +42,7 @@ Public Class clsCNQuoteExtraCharge
 			typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
 		End Try
 
-		Return False
+		Return ""
 
 	End Function
 
