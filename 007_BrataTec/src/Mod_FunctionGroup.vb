@@ -65,6 +65,7 @@ Module Mod_FunctionGroup
 				Case TrueFalseErrorType.False
 
 					sSQL = GetSQL_Insert_FunctionGroup(_FunctionGroup)
+					If sSQL = "" Then Return False
 
 					Dim sAutoFunctionGroupID As String = "@AutoFunctionGroupID"
 					' Captured directly after the group insert so @@IDENTITY still holds that
@@ -156,7 +157,8 @@ Module Mod_FunctionGroup
 						' codes and against translations in the current language only.
 						Select Case IsFunctionGroupExist(New SearchFunctionGroup_OptionTypes With {
 						.SearchKey = _FunctionGroup.Code,
-						.SearchType = SearchFunctionGroup_Types.Code_EqualTo
+						.SearchType = SearchFunctionGroup_Types.Code_EqualTo,
+						.ExceptID = _FunctionGroup.ID
 						}, False, _FunctionGroup.ML.LanguageID, False)
 							Case TrueFalseErrorType.False
 
@@ -232,8 +234,7 @@ Module Mod_FunctionGroup
 			If gdbcConnector.BeginTransaction Then
 				' All translated texts and link changes run as one batch in one transaction, so a
 				' failing statement leaves none of them applied.
-				If gdbcConnector.ExecTransaction(sSQL) Then
-					gdbcConnector.CommitTransaction()
+				If gdbcConnector.ExecTransaction(sSQL) AndAlso gdbcConnector.CommitTransaction() Then
 					Return True
 				Else
 					gdbcConnector.RollbackTransaction()
@@ -571,14 +572,15 @@ Module Mod_FunctionGroup
 				Case TrueFalseErrorType.True
 					IsFunctionGroupExist = TrueFalseErrorType.False
 				Case TrueFalseErrorType.False
-					' Only the first returned row is compared with ExceptID, so editing a group
-					' does not count its own code as a duplicate.
+					' Every returned row is compared with ExceptID, so editing a group does not
+					' count its own code as a duplicate, but another group's match still does.
 					If SearchOpt.ExceptID > 0 Then
-						If dsResult.Tables(0).Rows(0).Item("ID") = SearchOpt.ExceptID Then
-							IsFunctionGroupExist = TrueFalseErrorType.False
-						Else
-							IsFunctionGroupExist = TrueFalseErrorType.True
-						End If
+						IsFunctionGroupExist = TrueFalseErrorType.False
+						For Each drRow As DataRow In dsResult.Tables(0).Rows
+							If drRow.Item("ID") <> SearchOpt.ExceptID Then
+								IsFunctionGroupExist = TrueFalseErrorType.True
+							End If
+						Next
 					Else
 						IsFunctionGroupExist = TrueFalseErrorType.True
 					End If
