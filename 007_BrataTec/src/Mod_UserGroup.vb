@@ -74,6 +74,7 @@ Module Mod_UserGroup
                        }, True)
                 Case TrueFalseErrorType.False
                     sSQL = GetSQL_Insert_UserGroup(_UserGroup)
+                    If sSQL = "" Then Return False
                     Dim AutoUserGroupID As String = "@AutoGroupUserID"
                     sSQL &= " DECLARE " & AutoUserGroupID & " AS BIGINT "
                     ' This must come straight after the group insert and before any other insert,
@@ -107,8 +108,7 @@ Module Mod_UserGroup
 
                     ' When the transaction cannot begin, none of the statements run.
                     If gdbcConnector.BeginTransaction Then
-                        If gdbcConnector.ExecTransaction(sSQL) Then
-                            gdbcConnector.CommitTransaction()
+                        If gdbcConnector.ExecTransaction(sSQL) AndAlso gdbcConnector.CommitTransaction() Then
                             Return True
                         Else
                             gdbcConnector.RollbackTransaction()
@@ -216,8 +216,7 @@ Module Mod_UserGroup
             ' whole batch is rolled back and no partial change remains. If the transaction cannot
             ' begin, nothing runs and False is returned with no message.
             If gdbcConnector.BeginTransaction Then
-                If gdbcConnector.ExecTransaction(sSQL) Then
-                    gdbcConnector.CommitTransaction()
+                If gdbcConnector.ExecTransaction(sSQL) AndAlso gdbcConnector.CommitTransaction() Then
                     Return True
                 Else
                     gdbcConnector.RollbackTransaction()
@@ -406,14 +405,15 @@ Module Mod_UserGroup
                 Case TrueFalseErrorType.False
                     If SearchOpt.ExceptID > 0 Then
                         ' A UNION result takes its column names from its first SELECT, so [ID] is
-                        ' read here even when the row came from [UserGroup_ML].[UserGroupID]. Only
-                        ' the first row is compared with ExceptID. For example, if group 5 keeps
+                        ' read here even when the row came from [UserGroup_ML].[UserGroupID]. Every
+                        ' row is compared with ExceptID. For example, if group 5 keeps
                         ' its own code, the row returns 5, ExceptID is 5, and the result is False.
-                        If dsTemp.Tables(0).Rows(0)("ID") = SearchOpt.ExceptID Then
-                            IsUserGroupExist = TrueFalseErrorType.False
-                        Else
-                            IsUserGroupExist = TrueFalseErrorType.True
-                        End If
+                        IsUserGroupExist = TrueFalseErrorType.False
+                        For Each drRow As DataRow In dsTemp.Tables(0).Rows
+                            If drRow("ID") <> SearchOpt.ExceptID Then
+                                IsUserGroupExist = TrueFalseErrorType.True
+                            End If
+                        Next
                     Else
                         IsUserGroupExist = TrueFalseErrorType.True
                     End If
