@@ -455,12 +455,15 @@ Public Class SecurityClass
             For i As Integer = 0 To dsFN.Tables(0).Rows.Count - 1
 
                 mclsFunction = clsFunction.Populate_Function(dsFN, i)
+                sSQL = String.Empty
 
                 ds = gdbcConnector.GetDataSet("SELECT * FROM [Function] WHERE [ParentID] = " & mclsFunction.ID)
                 ch = gdbcConnector.DatasetIsEmpty(ds)
                 Select Case ch
                     Case LANTAVIA.Enums.TrueFalseErrorType.Error
                         gchlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, gdbcConnector.GetErrorException, MsgBoxStyle.Critical)
+                        gdbcConnector.RollbackTransaction()
+                        bReturn = False
                         Exit Try
                     Case LANTAVIA.Enums.TrueFalseErrorType.True
 
@@ -477,6 +480,7 @@ Public Class SecurityClass
                 sSQL += "DELETE FROM [Function_FunctionGroup] WHERE [FunctionID] = " & mclsFunction.ID & vbCrLf
 
                 bReturn = gdbcConnector.ExecTransaction(sSQL)
+                If bReturn = False Then Exit For
 
             Next
 
