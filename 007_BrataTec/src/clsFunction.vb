@@ -309,7 +309,7 @@ Public Class clsFunction
     ''' the list.
     ''' </summary>
     Friend Shared Function SaveFunctions(ByVal lstFunctions As SortedList) As Boolean
-        Dim bSuccess As Boolean
+        Dim bSuccess As Boolean = True
 
         Try
             ' Maps each list ID to its database ID. The IDs that new entries carry in the list
@@ -387,9 +387,8 @@ Public Class clsFunction
                 If bSuccess = False Then Exit For
             Next
 
-            If bSuccess Then
-                gdbcConnector.CommitTransaction()
-            Else
+            If bSuccess Then bSuccess = gdbcConnector.CommitTransaction()
+            If bSuccess = False Then
                 gdbcConnector.RollbackTransaction()
                 gchlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, gdbcConnector.GetErrorException, MsgBoxStyle.Critical)
             End If
