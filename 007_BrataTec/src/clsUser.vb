@@ -297,6 +297,7 @@ Public Class clsUser
         Dim typTransaction As TB_User_UserGroup
         Dim i As Integer
         Dim bolOK As Boolean
+        Dim bolInTrans As Boolean = False
 
 
         Try
@@ -306,6 +307,7 @@ Public Class clsUser
                 Exit Function
             End If
             If gdbcConnector.BeginTransaction = False Then Insert_User = False : Exit Function
+            bolInTrans = True
 
             sSQL = GetSQL_Insert_User(typUser, gtypConnection)
             bolOK = gdbcConnector.ExecTransaction(sSQL)
@@ -341,6 +343,7 @@ Public Class clsUser
 
             Exit Function
         Catch ex As Exception
+            If bolInTrans Then gdbcConnector.RollbackTransaction()
             gchlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex.Message, Microsoft.VisualBasic.MsgBoxStyle.Critical)
             Insert_User = False
             Exit Function
