@@ -151,11 +151,10 @@ Public Class clsUserWarehouse
 
             sSQL = GetSQL_UserWarehouse(typConnection, sSearchClause)
 
-            ' The query runs on typConnection, but the emptiness check and its error report use
-            ' the global gdbcConnector and gchlHandler.
+            ' The query, the emptiness check and its error report all use typConnection.
             dtsDataset = typConnection.dbcConnector.GetDataSet(sSQL)
-            If gdbcConnector.DatasetIsEmpty(dtsDataset) = TrueFalseErrorType.ErrorException Then
-                gchlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, gdbcConnector.GetErrorException, MsgBoxStyle.Critical)
+            If typConnection.dbcConnector.DatasetIsEmpty(dtsDataset) = TrueFalseErrorType.ErrorException Then
+                typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
             Else
                 ' Only WarehouseID is collected, and duplicates are kept. An empty result gives an
                 ' empty list.
