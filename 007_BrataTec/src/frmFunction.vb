@@ -86,6 +86,15 @@ Public Class frmFunction
                 'New record at top level
                 objFunction.ParentID = 0
                 ndeNewFunction = trvFunctions.AppendNode(Values, -1)
+            ElseIf bInsertBefore = True OrElse bInsertAfter = True Then
+                'New record sibling of selected node
+                If _ndeFocusedNode.ParentNode Is Nothing Then
+                    objFunction.ParentID = 0
+                    ndeNewFunction = trvFunctions.AppendNode(Values, -1)
+                Else
+                    objFunction.ParentID = CType(_lstFunctions(_ndeFocusedNode.ParentNode.Tag), LANTAVIA.Entities.cls_Function).ID
+                    ndeNewFunction = trvFunctions.AppendNode(Values, _ndeFocusedNode.ParentNode)
+                End If
             Else
                 'New record child of selected parent
                 objFunction.ParentID = CType(_lstFunctions(_ndeFocusedNode.Tag), LANTAVIA.Entities.cls_Function).ID
@@ -95,8 +104,8 @@ Public Class frmFunction
             ndeNewFunction.Tag = objFunction.ID
 
             If bInsertBefore = True Then
-                ' The new node has just been appended under the focused node, so this index is
-                ' applied within that node's children.
+                ' The new node has just been appended beside the focused node, so this index is
+                ' applied among the focused node's siblings.
                 trvFunctions.SetNodeIndex(ndeNewFunction, trvFunctions.GetNodeIndex(_ndeFocusedNode))
             End If
 
@@ -271,8 +280,9 @@ Public Class frmFunction
                     Case LANTAVIA.Enums.TrueFalseErrorType.Err
 
                         'Try to get lock - there may be another process running
-                        Call DBStructure.clsRecordLock.LockRecord(_lLockTypeID, 0, gtypConnection, Me.Text())
-                        blnLockSet = True
+                        If DBStructure.clsRecordLock.LockRecord(_lLockTypeID, 0, gtypConnection, Me.Text()) = False Then
+                            blnLockSet = True
+                        End If
                 End Select
 
                 If blnLockSet = True Then
@@ -484,6 +494,7 @@ Public Class frmFunction
             If Sel.ParentNode.ParentNode Is Nothing Then
                 objFunction.ParentID = 0
                 trvFunctions.MoveNode(Sel, Nothing)
+                trvFunctions.SetNodeIndex(Sel, lPreviousIndex)
             Else
                 Dim objParent As LANTAVIA_DX_TreeList.LANTAVIA_DX_TreeListNode = CType(Sel.ParentNode, LANTAVIA_DX_TreeList.LANTAVIA_DX_TreeListNode)
                 Dim objGrandparentNode As LANTAVIA_DX_TreeList.LANTAVIA_DX_TreeListNode = CType(Sel.ParentNode.ParentNode, LANTAVIA_DX_TreeList.LANTAVIA_DX_TreeListNode)
