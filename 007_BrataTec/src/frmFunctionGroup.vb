@@ -101,7 +101,7 @@ Public Class frmFunctionGroup
     Private _lstUserGroupsAfter As New List(Of Long)
     Private _bEnableRemoveUserGroup As Boolean = True
     ''' <summary>
-    ''' Set only after SaveFormToClass succeeds in SaveFunctionGroup.
+    ''' Set only after SaveFunctionGroup has saved the group.
     ''' </summary>
     Private _bSavedChanges As Boolean = False
 
@@ -676,7 +676,9 @@ Public Class frmFunctionGroup
                             _bEnableRemoveUserGroup = False
 
                         Case TrueFalseErrorType.Error_Occurred
-                            DBStructure.clsRecordLock.LockRecord(_lLockTypeID, typFunctionGroup.ID, gtypConnection, typFunctionGroup.Description)
+                            If DBStructure.clsRecordLock.LockRecord(_lLockTypeID, typFunctionGroup.ID, gtypConnection, typFunctionGroup.Description) Then
+                                DBStructure.clsRecordLock.UnLockRecord(_lLockTypeID, typFunctionGroup.ID, gtypConnection)
+                            End If
                             _typFunctionGroup = Nothing
                             Exit Sub
                     End Select
@@ -740,6 +742,8 @@ Public Class frmFunctionGroup
         Try
             Dim dsData As DataSet
             Dim typSearchOptions As SearchUserGroup_FunctionGroup_OptionTypes
+            tlUserGroup.Nodes.Clear()
+            _lstUserGroupsBefore.Clear()
             typSearchOptions.SearchKey = _typFunctionGroup.ID
 
             'Security.
@@ -775,8 +779,8 @@ Public Class frmFunctionGroup
                         trvNode.CheckState = System.Windows.Forms.CheckState.Unchecked
 
                         ' The before lists are the baseline for the diffs in SaveFunctionGroup and
-                        ' ShouldContinueWithoutSave. ClearFunctionGroupDetail is the only place
-                        ' that empties them.
+                        ' ShouldContinueWithoutSave. ClearFunctionGroupDetail empties them, and this
+                        ' sub also empties the user-group list before it reloads.
                         _lstUserGroupsBefore.Add(CType(tbl.Rows(li)("ID"), Long))
                     Next
                     tbl = Nothing
@@ -973,7 +977,7 @@ Public Class frmFunctionGroup
                 End If
             End With
 
-            If bResult = True Then
+            If bResult = True AndAlso bSuccess = True Then
                 ' Set before Close so that FormClosing skips the unsaved-changes prompt.
                 _bSavedChanges = True
 
@@ -1434,7 +1438,7 @@ Public Class frmFunctionGroup
 
     Private Sub frmFunctionGroup_FormClosing(sender As Object, e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
         Try
-            ' This flag is set once SaveFormToClass succeeds, so closing after a save skips the
+            ' This flag is set once the group is saved, so closing after a save skips the
             ' prompt.
             If _bSavedChanges Then
                 Exit Sub
