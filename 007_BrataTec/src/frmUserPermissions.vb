@@ -138,7 +138,8 @@ Public Class frmUserPermissions
                         If IsNothing(ndeNode) Then GoTo Next_Row
 
                         If drwFunction.Item("Checked") = YesNoType.Yes Then
-                            ndeNode.CheckState = CheckState.Checked
+                            ' A node already made Indeterminate by its children keeps that state.
+                            If Not ndeNode.CheckState = CheckState.Indeterminate Then ndeNode.CheckState = CheckState.Checked
                         Else
                             ndeNode.CheckState = CheckState.Unchecked
                         End If
