@@ -533,6 +533,16 @@ Public Class StandInFormsTests
             Assert.Equal(dteLocal.AddHours(If(dteLocal.Month = 12, -11, -10)), DBStructure.clsTripPlanActLine.GetTMS_TripPlanActLine(sLast, gtypConnection, True).LineTime)
             Assert.Equal(dteLocal, DBStructure.clsTripPlanActLine.GetTMS_TripPlanActLine(sLast, gtypConnection).LineTime)
         Next
+
+        ' A break of 1.5 hours, saved under a comma decimal culture.
+        Dim culSaved As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.True(DBStructure.clsTripPlanActLine.SaveTripPlanActLines(New List(Of cls_TMS_TripPlanActLine) From {New cls_TMS_TripPlanActLine With {.TripPlanID = lPlanID, .LineTime = Today, .BreakLength = 1.5}}, lZoneID, gtypConnection))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culSaved
+        End Try
+        Assert.Equal({"1.5"}, ReadLines("SELECT [BreakLength] FROM [TMS_TripPlanActLine] WHERE [BreakLength] > 0"))
     End Sub
 
 End Class
