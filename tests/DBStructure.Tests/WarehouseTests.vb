@@ -147,6 +147,7 @@ Public Class WarehouseTests
     Public Sub AWarehouseWithAGeocodedAddressIsSaved_UnderACommaDecimalCulture()
         Dim typWarehouse As New cls_WMS_Warehouse With {.Code = "WH2", .Description = "Second warehouse",
             .Address = New cls_Address With {.Address = "1 Main St", .Suburb = "Town", .Latitude = -33.8688D, .Longitude = 151.2093D}}
+        typWarehouse.WarehouseTargets.Add(New cls_WMS_WarehouseTargets With {.TargetMonth = 1, .AvgPerSale = 12.5})
         Dim culSaved As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
         Try
@@ -155,6 +156,7 @@ Public Class WarehouseTests
             Threading.Thread.CurrentThread.CurrentCulture = culSaved
         End Try
         Assert.Equal({"-33.8688|151.2093"}, ReadLines("SELECT [Latitude], [Longitude] FROM [Address] WHERE [ID] = @ID", "|", New Hashtable From {{"@ID", typWarehouse.AddressID}}))
+        Assert.Equal({"12.5"}, ReadLines("SELECT [AvgPerSale] FROM [WMS_WarehouseTargets]"))
     End Sub
 
     ''' <summary>What the handler and the database reported, for a failed step.</summary>
