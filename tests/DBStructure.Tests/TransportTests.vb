@@ -12,7 +12,8 @@ Imports LANTAVIA.Enums
 ''' transit; a customer order's consignment waits for its receiver's confirmation; a booking
 ''' reference and a carrier's paid postage are read back; a proof of pickup is recorded, and one
 ''' without its reason note refused; a charge of a container booked with its consignment stays on
-''' that container.
+''' that container. A web user updated with an e-mail, a consignment field and a debtor
+''' removed keeps them all.
 ''' </summary>
 Public Class TransportTests
 
@@ -437,5 +438,24 @@ Public Class TransportTests
         End Try
         Assert.Equal({"12.5|0.75"}, ReadLines("SELECT [TotalKm], [EstimatedDrivingTime] FROM [TMS_ManualTripPlan]"))
         Assert.Equal({"7.25|0.75"}, ReadLines("SELECT [Km], [TravelTime] FROM [TMS_ManualTripPlanLine]"))
+    End Sub
+
+    <Fact>
+    Public Sub WebUser_UpdatedWithAnEmailAConsignmentFieldAndADebtorRemoved_KeepsThatAll()
+        StartOnNewDatabase("TransportWebUserTest")
+        ' The first web user, ID 1, with three debtors, the first its default.
+        Dim lWebUserID As Long = Insert("INSERT INTO [WebUser] ([UserName], [DisplayName]) VALUES ('web', 'Web')")
+        Assert.Equal(1L, lWebUserID)
+        Insert("INSERT INTO [WebUserDebtor] ([WebUserID], [DebtorID], [IsDefault]) VALUES (1, 11, 1), (1, 12, 0), (1, 13, 0)")
+        Dim typWebUser As cls_WebUser = clsWebUser.GetWebUser(lWebUserID, gtypConnection)
+        typWebUser.Email = {New cls_Email With {.EmailAddress = "web@example.com"}}
+        typWebUser.WebConsignmentField.Add(New cls_WebConsignmentField With {.ConsignmentFieldID = 3})
+        ' The debtor grid after the user removed debtor 13's row.
+        Dim grdDebtors As New LANTAVIAGrid.XtraDBGrid With {.DataSource = gtypConnection.dbcConnector.GetDataSet("SELECT [ID], [WebUserID], [DebtorID], [IsDefault], '' AS [DebtorNo] FROM [WebUserDebtor] WHERE [DebtorID] <> 13").Tables(0)}
+        Assert.True(New clsWebUserDebtor().Populate_WebUserDebtor(grdDebtors, typWebUser.WebUserDebtors, gtypConnection), gchlHandler.GetMessageHistory())
+        Assert.True(clsWebUser.UpdateWebUser(typWebUser, gtypConnection), gchlHandler.GetMessageHistory())
+        Assert.Equal({"web@example.com|1"}, ReadLines("SELECT [EmailAddress], [ReferenceID] FROM [Email]"))
+        Assert.Equal({"1|3"}, ReadLines("SELECT [WebUserID], [ConsignmentFieldID] FROM [WebConsignmentField]"))
+        Assert.Equal({"11", "12"}, ReadLines("SELECT [DebtorID] FROM [WebUserDebtor] ORDER BY [DebtorID]"))
     End Sub
 End Class
