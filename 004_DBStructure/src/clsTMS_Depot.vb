@@ -366,8 +366,8 @@ Public Class clsTMS_Depot
                 bResult = clsDepot_ML.Update_TMS_Depot_ML(typTMS_Depot, typConnection)
             End If
 
+            If bResult Then bResult = typConnection.dbcConnector.CommitTransaction()
             If bResult Then
-                typConnection.dbcConnector.CommitTransaction()
                 Return True
             Else
                 typConnection.dbcConnector.RollbackTransaction()
@@ -412,8 +412,8 @@ Public Class clsTMS_Depot
                 bResult = sInsertSQL <> "" AndAlso typConnection.dbcConnector.ExecTransaction(sSQL)
             End If
 
+            If bResult Then bResult = typConnection.dbcConnector.CommitTransaction()
             If bResult Then
-                typConnection.dbcConnector.CommitTransaction()
                 Return True
             Else
                 typConnection.dbcConnector.RollbackTransaction()
