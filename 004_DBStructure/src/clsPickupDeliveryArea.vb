@@ -346,8 +346,8 @@ Public Class clsPickupDeliveryArea
             If bSucceeded Then
                 bSucceeded = clsPickupDeliveryAreaDepot.SaveAreaDepots(typPickupDeliveryArea, typConnection)
             End If
+            If bSucceeded Then bSucceeded = typConnection.dbcConnector.CommitTransaction()
             If bSucceeded = True Then
-                typConnection.dbcConnector.CommitTransaction()
                 bCommence = True
             Else
                 typConnection.dbcConnector.RollbackTransaction()
@@ -382,8 +382,8 @@ Public Class clsPickupDeliveryArea
             If bSucceeded Then
                 bSucceeded = clsPickupDeliveryAreaDepot.SaveAreaDepots(typPickupDeliveryArea, typConnection)
             End If
+            If bSucceeded Then bSucceeded = typConnection.dbcConnector.CommitTransaction()
             If bSucceeded = True Then
-                typConnection.dbcConnector.CommitTransaction()
                 bCommence = True
             Else
                 typConnection.dbcConnector.RollbackTransaction()
