@@ -328,8 +328,8 @@ Public Class clsDebtor
             If bWithinTxn Then
                 Return bOK
             Else
+                If bOK Then bOK = typConnection.dbcConnector.CommitTransaction()
                 If bOK Then
-                    typConnection.dbcConnector.CommitTransaction()
                     Return True
                 Else
                     typConnection.dbcConnector.RollbackTransaction()
