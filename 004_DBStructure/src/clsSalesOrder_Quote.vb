@@ -36,7 +36,7 @@ Public Class clsSalesOrder_Quote
   ''' <summary>
   ''' Sets the quote's financial status and links it to lSalesOrderID in one statement. With
   ''' bWithinTxn True the caller owns the transaction and nothing is begun, committed or rolled
-  ''' back here. Returns False on a failed statement or an exception.
+  ''' back here. Returns False on a failed statement or commit, or an exception.
   ''' </summary>
   Public Shared Function UpdateFinancialStatusID(lFinancialStatusID As Int64, lSalesQuoteID As Int64, bWithinTxn As Boolean,
                                                  ByVal lSalesOrderID As Int64, typConnection As IConnectionVars) As Boolean
@@ -60,9 +60,8 @@ Public Class clsSalesOrder_Quote
         bSuccess = .ExecTransaction(sSQLString)
 
         If bWithinTxn = False Then
-          If bSuccess = True Then
-            .CommitTransaction()
-          Else
+          If bSuccess = True Then bSuccess = .CommitTransaction()
+          If bSuccess = False Then
             .RollbackTransaction()
           End If
         End If
