@@ -509,6 +509,16 @@ Public Class StandInFormsTests
     End Sub
 
     <Fact>
+    Public Sub DataWizardCriteria_NumberRange_TakesInTheRowsOnItsEnds()
+        For i As Integer = 1 To 5
+            Insert("INSERT INTO [WMS_BinLocation] ([Code], [WarehouseID]) VALUES (@Code, @Warehouse)", New Hashtable From {{"@Code", "B" & i}, {"@Warehouse", i}})
+        Next
+        Dim typCriteria As New DBStructure.cls_MELNEREX_Report_Criteria(gtypConnection) With {.FieldAlias = "WarehouseID", .SqlDataType = enumSQLDataType.Int,
+                                                                                             .SearchTypeEnum = enumSearchType.NumberRangeIsBetween, .RangeFrom = "2", .RangeTo = "4"}
+        Assert.Equal({"B2", "B3", "B4"}, ReadLines("SELECT [Code] FROM [WMS_BinLocation] WHERE " & typCriteria.FilterString & " ORDER BY [Code]"))
+    End Sub
+
+    <Fact>
     Public Sub NewJob_TakesItsNumberOnAConnectionOfItsOwn_WhileTheJobsTransactionIsOpen()
         Insert("INSERT INTO [Param] ([Param], [Code], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3]) VALUES ('AUTO_NUMBER', 'COMMON_NUMBER', 4, 1, 'MFG_Job', 'JobNumber', 'J')", Nothing)
         Dim swWatch As Stopwatch = Stopwatch.StartNew()
