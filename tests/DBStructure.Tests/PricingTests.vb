@@ -388,6 +388,16 @@ Public Class PricingTests
         Click(frmNumber, "btnSave")
         Assert.True(frmNumber.Successful)
         Assert.Equal(4, frmNumber.EnteredNumber)
+        ' A fractional default saved unedited under a comma-decimal culture keeps its fraction.
+        Dim culSaved As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            frmNumber = Open(Of DBStructure.frmNumberSelection)("mnunumberselection", Sub(frm) frm.DefaultNumber = 2.5)
+            Click(frmNumber, "btnSave")
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culSaved
+        End Try
+        Assert.Equal(2.5, frmNumber.EnteredNumber)
 
         Dim frmQuestion As DBStructure.frmQuestionBox = Open(Of DBStructure.frmQuestionBox)("mnuquestionbox", Sub(frm)
                                                                                                              frm.LoadMessage("Which one?")
