@@ -160,6 +160,16 @@ Public Class ScreenTests
         Assert.Equal("CUST1|First customer|||", Shown(frmPromotion, "grdCustomers")(0))
         Dim tabDetails As TabControl = Ctl(Of TabControl)(frmPromotion, "tabDetails")
         Assert.True(tabDetails.GetTabRect(1).Height > 0)
+        ' A product style's line takes a unit typed in, one of its products' units.
+        Dim lEachID As Long = Exec("INSERT INTO [Param] ([Param], [Code], [Description]) VALUES ('UNIT_OF_MEASURE', 'EA', 'Each')")
+        Dim lBoxID As Long = Exec("INSERT INTO [Param] ([Param], [Code], [Description]) VALUES ('UNIT_OF_MEASURE', 'BOX', 'Box')")
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [ProductStyle] ([Code], [Description]) VALUES ('STY1', 'First style')"))
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [Product] ([Code], [LongDescription], [ProductStyleID], [Sales_UOMID]) SELECT 'PROD1', 'First product', [ID], @Each FROM [ProductStyle]", New Hashtable From {{"@Each", lEachID}}))
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [ProdAltUOM] ([ProductID], [UOMID]) SELECT [Product].[ID], [Param].[ID] FROM [Product], [Param] WHERE [Param].[Param] = 'UNIT_OF_MEASURE'"))
+        CType(Ctl(Of Control)(frmPromotion, "rdoMultiple"), Object).Checked = True
+        Type(frmPromotion, "grdProducts", 0, "ProductStyleCode", "STY1")
+        Type(frmPromotion, "grdProducts", 0, "UOMCode", "BOX")
+        Assert.Equal(lBoxID, CLng(CType(Ctl(Of Control)(frmPromotion, "grdProducts"), Object).DataSource(0)("UOMID")))
     End Sub
 
     <Fact>
