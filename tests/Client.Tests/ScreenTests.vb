@@ -126,6 +126,9 @@ Public Class ScreenTests
     <Fact>
     Public Sub ProductPriceLevels_GridTakesItsColumnStyles_APriceTypedInAnotherRow_AndAFilledLevelStaysTicked()
         Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [PriceLevel] ([Code], [Description], [DiscountLevel]) VALUES ('RETAIL', 'Retail', 1)"))
+        For iDigit As Integer = 0 To 9
+            Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [Rounding] ([Digit], [DirectionID], [NearestValue]) SELECT @Digit, [ID], 0 FROM [Param] WHERE [Param] = 'ROUNDING_DIRECTION' AND [Code] = 'Up'", New Hashtable From {{"@Digit", iDigit}}))
+        Next
         Dim lUnitID As Long = Exec("INSERT INTO [Param] ([Param], [Code], [Description]) VALUES ('UNIT_OF_MEASURE', 'EA', 'Each')")
         Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [Product] ([PrincipalID], [Code], [LongDescription], [Sales_UOMID]) VALUES (@Principal, 'PROD1', 'First product', @Unit), (@Principal, 'PROD2', 'Second product', @Unit)",
                                                         New Hashtable From {{"@Unit", lUnitID}, {"@Principal", CLng(e_IMS_PrincipalID.IMS_PrincipalID)}}))
@@ -143,6 +146,12 @@ Public Class ScreenTests
         Ctl(Of Button)(frmLevels, "btnPreviewResult").PerformClick()
         Assert.Equal({"True|RETAIL|Retail|0.00|0.00"}, Shown(frmLevels, "grdPriceLevelSelect"))
         Assert.Equal({"PROD1|First product||EA||0.000000|0.000000|12.000000", "PROD2|Second product||EA||0.000000|0.000000|12.000000"}, Shown(frmLevels, "grdPriceLevel"))
+        ' Rounding up to an ending of 0 at 2 decimals leaves a whole amount as it is.
+        CType(Ctl(Of Control)(frmLevels, "chkRounding"), Object).Checked = True
+        CType(Ctl(Of Control)(frmLevels, "cmbRoundToNoOfDecimal"), Object).SelectedIndex = 2
+        Ctl(Of Control)(frmLevels, "txtAmount").Text = "13"
+        Ctl(Of Button)(frmLevels, "btnPreviewResult").PerformClick()
+        Assert.Equal({"PROD1|First product||EA||0.000000|0.000000|13.000000", "PROD2|Second product||EA||0.000000|0.000000|13.000000"}, Shown(frmLevels, "grdPriceLevel"))
         ClickBox(frmLevels, "grdPriceLevelSelect", 0, "Select")
         Assert.Equal({"False|RETAIL|Retail|0.00|0.00"}, Shown(frmLevels, "grdPriceLevelSelect"))
         gchlHandler.GetMessageHistory()
