@@ -279,6 +279,13 @@ Public Class SecurityTests
         frmGroup = EditFromListing(Of BrataTec.frmFunctionGroup)("mnufunctiongroup_listing", "FG_STOCK")
         Assert.Equal({"UG_CLERKS"}, TreeShown(Ctl(frmGroup, "tlUserGroup")))
         Assert.Equal({"Stock Count", "Labels"}, TreeShown(Ctl(frmGroup, "tlLANTAVIAFunctions"), True))
+
+        ' A new group under a code in use is refused, and the screen stays open with what was typed.
+        frmGroup = Open("mnufunctiongroup_entry")
+        Ctl(frmGroup, "txtGroupName").Text = "FG_STOCK"
+        Ctl(frmGroup, "btnSave").PerformClick()
+        Assert.Equal(vbCrLf & gchlHandler.GetMLMessage("frmFunctionGroup_7"), gchlHandler.GetMessageHistory())
+        Assert.False(frmGroup.IsDisposed)
     End Sub
 
     ''' <summary>Adds a function on the functions screen as its New item does, with the type at iType in the dialog.</summary>
