@@ -324,6 +324,22 @@ Public Class SecurityTests
 
         frmFunctions = Open("mnufunction_edit")
         Assert.Equal({"Stock Count", "Stock Movements"}, TreeShown(Ctl(frmFunctions, "trvFunctions")))
+
+        ' Insert Before puts the new function beside the focused one, not under it.
+        Ctl(frmFunctions, "trvFunctions").FocusedNode = TreeNodeOf(Ctl(frmFunctions, "trvFunctions"), "Stock Movements")
+        WithDialog(Of BrataTec.frmFunctionItem)(Sub() Member(frmFunctions, "mnuInsertBefore").PerformClick(),
+                                               Sub(frmItem)
+                                                   Ctl(frmItem, "txtName").Text = "mnuStockCheck"
+                                                   Ctl(frmItem, "txtTitle").Text = "Stock Check"
+                                                   Ctl(frmItem, "txtNotes").Text = "new function"
+                                                   Ctl(frmItem, "cmbType").SelectedIndex = 0
+                                                   Ctl(frmItem, "btnSave").PerformClick()
+                                               End Sub)
+        Ctl(frmFunctions, "btnSave").PerformClick()
+        frmFunctions.Close()
+        frmFunctions = Open("mnufunction_edit")
+        Assert.Equal({"Stock Count", "Stock Check", "Stock Movements"}, TreeShown(Ctl(frmFunctions, "trvFunctions")))
+        Assert.Null(TreeNodeOf(Ctl(frmFunctions, "trvFunctions"), "Stock Check").ParentNode)
     End Sub
 
     <Fact>
