@@ -511,8 +511,8 @@ Partial Public Class clsMFGJob
             If Not _dbcConnector.ExecTransaction(sSQL) Then
                 Throw New ApplicationException("Completion request update failed for job " & lJobID)
             End If
-            If bWithinTxn = False Then
-                _typConnection.dbcConnector.CommitTransaction()
+            If bWithinTxn = False AndAlso Not _typConnection.dbcConnector.CommitTransaction() Then
+                Throw New ApplicationException("Completion request commit failed for job " & lJobID)
             End If
 
             clsCommonFunctions.DebugWriteline("clsMFGJob(3229) update completed " & lJobID & " " & Format(Date.Now, "hh:mm:ss"))
