@@ -96,7 +96,7 @@ Partial Public Class clsMFGJob
                             sJobNumber = clsCommonNumber.GenerateCommonNumber(typSeparateConnection)
                             ' An empty string means GenerateCommonNumber failed (it reports the error itself).
                             If sJobNumber = "" Then Throw New Exception("No job number was generated.")
-                            typSeparateConnection.dbcConnector.CommitTransaction()
+                            If Not typSeparateConnection.dbcConnector.CommitTransaction() Then Throw New Exception("The job number was not committed.")
                         Catch
                             typSeparateConnection.dbcConnector.RollbackTransaction()
                             Throw
