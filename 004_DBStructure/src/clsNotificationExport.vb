@@ -2815,18 +2815,17 @@ WriteFileComplete:
                     Return False
                 End Try
             End If
-            Dim fsFile As Stream = File.Create(sFileName)
+            Using fsFile As Stream = File.Create(sFileName)
 
-            If fsFile IsNot Nothing Then
-                ' WriteTo copies the whole buffer regardless of Position, so no rewind is needed.
-                fstStream.WriteTo(fsFile)
-                fsFile.Flush()
-                fsFile.Close()
-                fsFile = Nothing
-                Return True
-            Else
-                Return False
-            End If
+                If fsFile IsNot Nothing Then
+                    ' WriteTo copies the whole buffer regardless of Position, so no rewind is needed.
+                    fstStream.WriteTo(fsFile)
+                    fsFile.Flush()
+                    Return True
+                Else
+                    Return False
+                End If
+            End Using
 
         Catch ex As Exception
             ex.Data("ExtraInfo") = GetExtraLoggingInfo(typEvent, lstData, typConnection)
