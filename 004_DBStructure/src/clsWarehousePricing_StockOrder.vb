@@ -432,10 +432,6 @@ NextLine:
                 typStockOrderEC.ChargeTotal = gcmlFunction.GetValue(_typConnection.mlpProcessor.FormatNumber(typStockOrderEC.ChargeTotal, "Currency"), -1)
 
 NextEC:
-                ' Manually overridden charges skip pricing but still count toward the extra charge
-                ' total.
-                decTotalExtraCharges += typStockOrderEC.ChargeTotal
-
                 typStockOrderEC = Nothing
             Next
 
@@ -443,13 +439,12 @@ NextEC:
             typStockOrder.SubTotal = decTotalLineTotal
             AddFuelLevyExtraCharge(typStockOrder)
 
-            decTotalExtraCharges = 0.0
+            ' The extra charges are summed after the fuel levy step, so TotalExtraCharges and tax
+            ' include the levy charge, and manually overridden charges count too.
             For Each typECAfterLevy As cls_StockOrderExtraCharges In typStockOrder.StockOrderExtraCharges
                 decTotalExtraCharges += typECAfterLevy.ChargeTotal
             Next
 
-            ' decTotalExtraCharges is summed again after the fuel levy step, so TotalExtraCharges
-            ' and tax here include the levy charge.
             With typStockOrder
                 ' Tax is taken on the unrounded sums, then each figure is rounded on its own.
                 ' Worked example: (100 + 20) × 15 / 100 = 18.

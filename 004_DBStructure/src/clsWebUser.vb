@@ -126,10 +126,7 @@ Public Class clsWebUser
 
       bResult = typConnection.dbcConnector.ExecTransaction(sSQL)
 
-      If bResult = True Then
-        bResult = typConnection.dbcConnector.CommitTransaction
-      End If
-
+      If bResult = True Then bResult = typConnection.dbcConnector.CommitTransaction()
       If bResult = True Then
         Return True
       Else

@@ -82,19 +82,15 @@ Public Class frmFunction
             Dim ndeNewFunction As New LANTAVIA_DX_TreeList.LANTAVIA_DX_TreeListNode()
 
             ' ParentID 0 is what LoadFunctions treats as top level.
-            If _ndeFocusedNode Is Nothing Then
+            ' An insert before or after a top-level node is a top-level record too.
+            If _ndeFocusedNode Is Nothing OrElse ((bInsertBefore = True OrElse bInsertAfter = True) AndAlso _ndeFocusedNode.ParentNode Is Nothing) Then
                 'New record at top level
                 objFunction.ParentID = 0
                 ndeNewFunction = trvFunctions.AppendNode(Values, -1)
             ElseIf bInsertBefore = True OrElse bInsertAfter = True Then
                 'New record sibling of selected node
-                If _ndeFocusedNode.ParentNode Is Nothing Then
-                    objFunction.ParentID = 0
-                    ndeNewFunction = trvFunctions.AppendNode(Values, -1)
-                Else
-                    objFunction.ParentID = CType(_lstFunctions(_ndeFocusedNode.ParentNode.Tag), LANTAVIA.Entities.cls_Function).ID
-                    ndeNewFunction = trvFunctions.AppendNode(Values, _ndeFocusedNode.ParentNode)
-                End If
+                objFunction.ParentID = CType(_lstFunctions(_ndeFocusedNode.ParentNode.Tag), LANTAVIA.Entities.cls_Function).ID
+                ndeNewFunction = trvFunctions.AppendNode(Values, _ndeFocusedNode.ParentNode)
             Else
                 'New record child of selected parent
                 objFunction.ParentID = CType(_lstFunctions(_ndeFocusedNode.Tag), LANTAVIA.Entities.cls_Function).ID

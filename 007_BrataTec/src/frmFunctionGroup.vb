@@ -676,9 +676,7 @@ Public Class frmFunctionGroup
                             _bEnableRemoveUserGroup = False
 
                         Case TrueFalseErrorType.Error_Occurred
-                            If DBStructure.clsRecordLock.LockRecord(_lLockTypeID, typFunctionGroup.ID, gtypConnection, typFunctionGroup.Description) Then
-                                DBStructure.clsRecordLock.UnLockRecord(_lLockTypeID, typFunctionGroup.ID, gtypConnection)
-                            End If
+                            ' The group is dropped, so no lock is taken that Clear or Closed could not release.
                             _typFunctionGroup = Nothing
                             Exit Sub
                     End Select
