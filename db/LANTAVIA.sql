@@ -1,7 +1,7 @@
--- LANTAVIA: the tables the jobs read and write, in plain T-SQL (names and types as the code's SQL
+-- LANTAVIA: the tables the program reads and writes, in plain T-SQL (names and types as the code's SQL
 -- and entity classes use them), two scalar functions, and the seed rows a new database needs to
 -- start (language 1 and its formats, the first administrator, the Yes/No and record lock
--- parameters, the grid configurations of the screens the jobs open).
+-- parameters, the grid configurations of the screens).
 -- On SQL Server run it in a new database; runs here build <catalog>.sqlite from it through the
 -- SQL Server stand-in (stubs/SqlServerStandIn).
 
@@ -3378,7 +3378,7 @@ INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CRM_S
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CRM_STATUS', '1', 'Closed', 1)
 GO
 
--- ---------------------------------------------------------------- Grid configurations of the listings and grids the jobs open
+-- ---------------------------------------------------------------- Grid configurations of the listings and grids
 -- A listing (AdvancedSearch.Listing) reads the rows named by its form's Name: column 0 is the ID
 -- it hands back, column 1 the code. Its filter is put around the query, so the columns it names
 -- (Active, RestrictWarehouses, DefaultID, ...) are in the query's result. %NAME% markers take the
@@ -3929,7 +3929,7 @@ INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmSupport_8', 'There 
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsMasterBatch_StockIssued', 'Stock has already been issued to these batches: %V1% Continue?')
 GO
 
--- ---------------------------------------------------------------- Business-layer jobs 24 to 28 (004_DBStructure)
+-- ---------------------------------------------------------------- Business layer: transport, warehouse, orders and their lists (004_DBStructure)
 
 -- Transport: consignments, manifests, freight
 CREATE TABLE [Address] (
