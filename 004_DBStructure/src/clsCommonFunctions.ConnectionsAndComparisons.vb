@@ -726,15 +726,15 @@ Partial Public Class clsCommonFunctions
     Public Shared Sub SetDefaultWarehouse(ByRef txtWarehouse As LANTAVIA_DX_Controls.LANTAVIA_DX_Textbox_Advanced, typUser As LANTAVIA.Entities.cls_User, typConnection As Interfaces.IConnectionVars)
         Try
             If _typWMSGenDefaults Is Nothing Then _typWMSGenDefaults = New clsDefaultValueVar(typConnection, "WMS_GEN_DEFAULTS")
-            Dim whIdent As Long = _typWMSGenDefaults.GetValue_DefaultValue("WH_DEF")
+            Dim lWarehouseID As Long = _typWMSGenDefaults.GetValue_DefaultValue("WH_DEF")
             If typConnection.chlHandler.SecurityObject.RestrictToWarehouses Then
-                If Not typConnection.chlHandler.SecurityObject.RestrictedWarehousesList.Contains(whIdent) Then
-                    whIdent = 0
+                If Not typConnection.chlHandler.SecurityObject.RestrictedWarehousesList.Contains(lWarehouseID) Then
+                    lWarehouseID = 0
                 End If
             End If
             If txtWarehouse.ID = 0 Then
-                If whIdent > 0 Then
-                    txtWarehouse.ID = whIdent
+                If lWarehouseID > 0 Then
+                    txtWarehouse.ID = lWarehouseID
                     txtWarehouse.PopulateDetails(0)
                 End If
                 ' Runs after the general default, so a user's own default warehouse, when above 0,
@@ -748,9 +748,9 @@ Partial Public Class clsCommonFunctions
 
     Public Shared Sub SetWarehouseDefaultByUser(ByRef txtWarehouse As LANTAVIA_DX_Controls.LANTAVIA_DX_Textbox_Advanced, typUser As LANTAVIA.Entities.cls_User, typConnection As Interfaces.IConnectionVars)
         Try
-            Dim whIdent As Integer = typUser.DefaultWarehouseID
-            If whIdent > 0 Then
-                txtWarehouse.ID = whIdent
+            Dim lWarehouseID As Integer = typUser.DefaultWarehouseID
+            If lWarehouseID > 0 Then
+                txtWarehouse.ID = lWarehouseID
                 txtWarehouse.PopulateDetails(0)
             End If
         Catch ex As Exception
@@ -763,23 +763,23 @@ Partial Public Class clsCommonFunctions
     ''' against the restricted list when restriction is on; 0 means no usable default.
     ''' </summary>
     Public Shared Function GetDefaultWarehouseID(typConnection As Interfaces.IConnectionVars, typUser As LANTAVIA.Entities.cls_User) As Long
-        Dim whIdent As Long
+        Dim lWarehouseID As Long
         Try
             If typUser.DefaultWarehouseID > 0 Then
-                whIdent = typUser.DefaultWarehouseID
+                lWarehouseID = typUser.DefaultWarehouseID
             Else
                 If _typWMSGenDefaults Is Nothing Then _typWMSGenDefaults = New clsDefaultValueVar(typConnection, "WMS_GEN_DEFAULTS")
-                whIdent = _typWMSGenDefaults.GetValue_DefaultValue("WH_DEF")
+                lWarehouseID = _typWMSGenDefaults.GetValue_DefaultValue("WH_DEF")
             End If
-            If whIdent > 0 AndAlso typConnection.chlHandler.SecurityObject.RestrictToWarehouses Then
-                If Not typConnection.chlHandler.SecurityObject.RestrictedWarehousesList.Contains(whIdent) Then
-                    whIdent = 0
+            If lWarehouseID > 0 AndAlso typConnection.chlHandler.SecurityObject.RestrictToWarehouses Then
+                If Not typConnection.chlHandler.SecurityObject.RestrictedWarehousesList.Contains(lWarehouseID) Then
+                    lWarehouseID = 0
                 End If
             End If
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
-        Return whIdent
+        Return lWarehouseID
     End Function
 
     ''' <summary>
