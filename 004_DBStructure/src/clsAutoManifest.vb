@@ -360,9 +360,9 @@ Public Class clsAutoManifest
                                 Continue For
                         End Select
 
-                        Dim qq As String = GetManTemplateQuery(typConnection, eManJobType, conDetails.DeliveryRunID, Val(rowConsignment("DeliveryRunDepotID").ToString()))
+                        Dim sTemplateQuery As String = GetManTemplateQuery(typConnection, eManJobType, conDetails.DeliveryRunID, Val(rowConsignment("DeliveryRunDepotID").ToString()))
                         Dim typManifestTemplate As LANTAVIA.Entities.cls_TMS_ManifestTemplate =
-                                clsTMS_ManifestTemplate.GetTMS_Manifest(qq, typConnection)
+                                clsTMS_ManifestTemplate.GetTMS_Manifest(sTemplateQuery, typConnection)
                         ' Consignments are grouped by delivery run together with delivery date, so
                         ' one run spread over several days gets one group, and later one manifest,
                         ' per day.
@@ -449,14 +449,14 @@ Public Class clsAutoManifest
                 Dim iDeliveryCountOK As Integer = lstDelRuns.Where(Function(x) x.dicValidConsignment(e_ManifestJobType.emjDelivery).Count > 0).Count
                 Dim iPickupCountOK As Integer = lstDelRuns.Where(Function(x) x.dicValidConsignment(e_ManifestJobType.emjPickup).Count > 0).Count
 
-                Dim par1 As String = ""
+                Dim sManifestCounts As String = ""
                 If iDeliveryCountOK > 0 And iPickupCountOK > 0 Then
-                    par1 = typConnection.chlHandler.GetMLMessage("clsAutoManifest_3", iPickupCountOK, iDeliveryCountOK)
+                    sManifestCounts = typConnection.chlHandler.GetMLMessage("clsAutoManifest_3", iPickupCountOK, iDeliveryCountOK)
                 Else
                     If iDeliveryCountOK > 0 Then
-                        par1 = typConnection.chlHandler.GetMLMessage("clsAutoManifest_4", iDeliveryCountOK)
+                        sManifestCounts = typConnection.chlHandler.GetMLMessage("clsAutoManifest_4", iDeliveryCountOK)
                     ElseIf iPickupCountOK > 0 Then
-                        par1 = typConnection.chlHandler.GetMLMessage("clsAutoManifest_5", iPickupCountOK)
+                        sManifestCounts = typConnection.chlHandler.GetMLMessage("clsAutoManifest_5", iPickupCountOK)
                     End If
                 End If
 
@@ -466,9 +466,9 @@ Public Class clsAutoManifest
                     ' the results message and processing continues without confirmation.
                     If bRunningInScheduler Then
                         typAutoManifestResults.sMessage += vbCrLf & typConnection.chlHandler.GetMLMessage("clsAutoManifest_7",
-                                                                            par1, sMissingDeliveryRuns & sMissingManifestTemplates)
+                                                                            sManifestCounts, sMissingDeliveryRuns & sMissingManifestTemplates)
                     Else
-                        nVal = typConnection.chlHandler.MLMsg_Handler("clsAutoManifest_1", vbYesNo, par1, sMissingDeliveryRuns & sMissingManifestTemplates)
+                        nVal = typConnection.chlHandler.MLMsg_Handler("clsAutoManifest_1", vbYesNo, sManifestCounts, sMissingDeliveryRuns & sMissingManifestTemplates)
                     End If
                     ' A No answer stops before any manifest is created, and the function returns
                     ' False.
