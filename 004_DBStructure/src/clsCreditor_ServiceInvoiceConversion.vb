@@ -214,8 +214,8 @@ Public Class clsCreditor_ServiceInvoiceConversion
 
                     .Notes = ""
 
-                    For six = 0 To .InvoiceSublines.Count - 1
-                        With .InvoiceSublines(six)
+                    For iSubline = 0 To .InvoiceSublines.Count - 1
+                        With .InvoiceSublines(iSubline)
                         End With
                     Next
 
