@@ -1552,7 +1552,7 @@ Public Class clsBOM
 		Dim strSQL As String = ""
 		Dim dtsData As DataSet
 		Dim lBOMID As Int64
-		Dim iMy As Integer = 0
+		Dim iRow As Integer = 0
 		' Reset only on the top-level call. Progress is raised only for iLevel 0.
 		If iLevel = 0 Then
 			_iTotalBoms = 0
@@ -1580,8 +1580,8 @@ Public Class clsBOM
 					_iTotalBoms = dtsData.Tables(0).Rows.Count
 				End If
 
-				For iMy = 0 To dtsData.Tables(0).Rows.Count - 1
-					lBOMID = dtsData.Tables(0).Rows(iMy)(0)
+				For iRow = 0 To dtsData.Tables(0).Rows.Count - 1
+					lBOMID = dtsData.Tables(0).Rows(iRow)(0)
 					' Both product IDs are 0, which sends ReplaceBOMProducts down the repoint
 					' path. A new version ID of 0 makes each call return 0 without changes.
 					' Per-parent results are not checked; the function returns True unless the
