@@ -358,9 +358,9 @@ Partial Public Class clsCommonFunctions
                 Dim sSep As String = ""
                 ' Uses each object's runtime type, so rows can differ in column count and order.
                 ' No header is written. A Nothing value leaves an empty cell.
-                For Each hed As System.Reflection.PropertyInfo In obj.GetType().GetProperties()
+                For Each pInfo As System.Reflection.PropertyInfo In obj.GetType().GetProperties()
                     result.Append(sSep)
-                    result.Append(hed.GetValue(obj))
+                    result.Append(pInfo.GetValue(obj))
                     sSep = sSeparator
                 Next
                 result.AppendLine("")
