@@ -912,11 +912,11 @@ Public Class clsConsignmentTemplate
             ' Rollback the transaction if required
             If UpdateConsignment = False Then
                 typConnection.dbcConnector.RollbackTransaction()
-                Dim xm As Exception = typConnection.dbcConnector.GetErrorException
+                Dim excError As Exception = typConnection.dbcConnector.GetErrorException
                 ' The handler is called only when the connector holds an exception. A False result
                 ' with no exception rolls back silently.
-                If xm Is Nothing = False Then
-                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, xm, MsgBoxStyle.Critical)
+                If excError Is Nothing = False Then
+                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, excError, MsgBoxStyle.Critical)
                 End If
             End If
 
