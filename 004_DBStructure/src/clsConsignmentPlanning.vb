@@ -504,7 +504,7 @@ Public Class clsConsignmentPlanning
                 If arrlines(l).DGWeightValue > 0 And lQty = 1 Then lDGQty = 1
 
                 'Create a new lines for every qty on that line
-                For l1 As Integer = 0 To lQty - 1
+                For iItem As Integer = 0 To lQty - 1
                     ' lItemRec runs across all lines of the consignment and is never reset per
                     ' line. It becomes ItemNo, and the manual barcode lookup below matches on it.
                     lItemRec += 1
@@ -528,13 +528,13 @@ Public Class clsConsignmentPlanning
                     ' Every item but the last gets a rounded share and the last takes the
                     ' remainder, so the items always add back to the line totals exactly. For
                     ' example, weight 10 over 3 items gives 3.333333, 3.333333 and 3.333334.
-                    If l1 < lQty - 1 Then
+                    If iItem < lQty - 1 Then
                         typCNItemLine.Weight = gcmlFunction.RoundNumber((arrlines(l).Weight / lQty), 6)
                         ' Only the first lDGQty items carry DG weight, and item lDGQty-1 takes the
                         ' DG remainder. For example, DG 7 with lDGQty 2 and lQty 3 gives 3.5, 3.5
                         ' and then 0 on the last item, because its remainder is 7 - 7.
-                        If lDGQty > 0 And l1 < lDGQty Then
-                            If l1 = lDGQty - 1 Then
+                        If lDGQty > 0 And iItem < lDGQty Then
+                            If iItem = lDGQty - 1 Then
                                 typCNItemLine.DGWeightValue = CDbl(arrlines(l).DGWeightValue - dTotalDGWeightValue)
                             Else
                                 typCNItemLine.DGWeightValue = gcmlFunction.RoundNumber((arrlines(l).DGWeightValue / lDGQty), 6)
@@ -638,7 +638,7 @@ Public Class clsConsignmentPlanning
                         ' them. Every later item gets clones with ID 0, so they save as new
                         ' readings.
                         For Each cmrExisting As cls_MeterReading In arrlines(l).MeterReadings
-                            If l1 = 0 Then
+                            If iItem = 0 Then
                                 cmrExisting.ReferenceLineID = typCNItemLine.ID
                             Else
                                 Dim cmrNew As cls_MeterReading = cmrExisting.Clone
