@@ -1208,22 +1208,22 @@ Public Class clsBatchPlanning
             End If
             If ScheduleContents = eBatchSchedulingContents.FirstShiftOnly Then
                 If clsPlanningCommon.CanStatusAllowScheduling(_typBatchCardPlan, typConnection, bAppliedToMirror) = False Then
-                    Dim sl As String = typConnection.prmParameters.GetParamID("BATCH_CARD_STATUS", SearchParam_Types.ID, _typBatchCard.StatusID, SearchParam_SortByTypes.ID)
+                    Dim sStatusID As String = typConnection.prmParameters.GetParamID("BATCH_CARD_STATUS", SearchParam_Types.ID, _typBatchCard.StatusID, SearchParam_SortByTypes.ID)
                     If bAppliedToMirror Then
-                        _alErrorMessages.Add(String.Format("WARN: Batch Code {0} status {1} - Schedule will mirror real Production times", _typBatchCard.BatchNumber, sl) & vbNewLine)
+                        _alErrorMessages.Add(String.Format("WARN: Batch Code {0} status {1} - Schedule will mirror real Production times", _typBatchCard.BatchNumber, sStatusID) & vbNewLine)
                     Else
-                        _alErrorMessages.Add(String.Format("WARN: Batch Code {0} schedule cannot be changed due to Status of {1} or it is already in production", _typBatchCard.BatchNumber, sl) & vbNewLine)
+                        _alErrorMessages.Add(String.Format("WARN: Batch Code {0} schedule cannot be changed due to Status of {1} or it is already in production", _typBatchCard.BatchNumber, sStatusID) & vbNewLine)
                     End If
                     bSuccess = True
                 End If
 
             Else
                 If clsPlanningCommon.CanStatusAllowScheduling(_typBatchCard, typConnection, bAppliedToMirror) = False Then
-                    Dim sl As String = typConnection.prmParameters.GetParamID("BATCH_CARD_STATUS", SearchParam_Types.ID, _typBatchCard.StatusID, SearchParam_SortByTypes.ID)
+                    Dim sStatusID As String = typConnection.prmParameters.GetParamID("BATCH_CARD_STATUS", SearchParam_Types.ID, _typBatchCard.StatusID, SearchParam_SortByTypes.ID)
                     If bAppliedToMirror Then
-                        _alErrorMessages.Add(String.Format("WARN: Batch Card {0} status {1} - Schedule will mirror real Production times", _typBatchCard.BatchNumber, sl) & vbNewLine)
+                        _alErrorMessages.Add(String.Format("WARN: Batch Card {0} status {1} - Schedule will mirror real Production times", _typBatchCard.BatchNumber, sStatusID) & vbNewLine)
                     Else
-                        _alErrorMessages.Add(String.Format("WARN: Batch Card {0} schedule cannot be changed due to Status of {1} ", _typBatchCard.BatchNumber, sl) & vbNewLine)
+                        _alErrorMessages.Add(String.Format("WARN: Batch Card {0} schedule cannot be changed due to Status of {1} ", _typBatchCard.BatchNumber, sStatusID) & vbNewLine)
                     End If
                     bSuccess = True
                 End If
@@ -1687,9 +1687,9 @@ Public Class clsBatchPlanning
                     If GenerateWARNMessages Then
                         If _gllWarn_WCFixedCapacity.Contains(typFMWorkCentre.ID) = False Then
                             _gllWarn_WCFixedCapacity.Add(typFMWorkCentre.ID)
-                            Dim sl As String = typConnection.prmParameters.GetParamID("UNIT_OF_MEASURE", SearchParam_Types.ID, typFMWorkCentre.CapacityUOMID, SearchParam_SortByTypes.ID)
+                            Dim sUOMID As String = typConnection.prmParameters.GetParamID("UNIT_OF_MEASURE", SearchParam_Types.ID, typFMWorkCentre.CapacityUOMID, SearchParam_SortByTypes.ID)
                             _alErrorMessages.Add(String.Format("WARN: Batch Code {0}, Multiples of the fixed capacity {1} {2} for Formula ID {3} Code {4} unsatisfied in Work Centre {5}",
-                                                               _typBatchCard.BatchNumber, typFMWorkCentre.MinQuantity, sl, _typBatchCard.FormulaID, _typBatchCard.Formula.Code,
+                                                               _typBatchCard.BatchNumber, typFMWorkCentre.MinQuantity, sUOMID, _typBatchCard.FormulaID, _typBatchCard.Formula.Code,
                                                                typFMWorkCentre._WorkCentre.Description) & vbNewLine)
                         End If
                     End If 'generate warn messages
@@ -2296,9 +2296,9 @@ Public Class clsBatchPlanning
                 Dim wcs As New clsPlanningCommon.clsWCShift(typFMWorkCentre.WorkCentreID, typShift.ID, typConnection)
                 If _gltypWarn_WCFixedCapacityCannotFitShift.Contains(wcs) = False Then
                     _gltypWarn_WCFixedCapacityCannotFitShift.Add(wcs)
-                    Dim sl As String = typConnection.prmParameters.GetParamID("UNIT_OF_MEASURE", SearchParam_Types.ID, typFMWorkCentre.CapacityUOMID, SearchParam_SortByTypes.ID)
+                    Dim sUOMID As String = typConnection.prmParameters.GetParamID("UNIT_OF_MEASURE", SearchParam_Types.ID, typFMWorkCentre.CapacityUOMID, SearchParam_SortByTypes.ID)
                     _alErrorMessages.Add(String.Format("WARN: Batch Code {0}, Fixed capacity of {1} {2} (Requires {3:n2} Hours) for Formula Code {4} in Work Centre {5} cannot fit in available Shift {6} (Available hours {7:n2})",
-                                                       _typBatchCard.BatchNumber, typFMWorkCentre.MinQuantity, sl, decHoursNeededForFixedQTY,
+                                                       _typBatchCard.BatchNumber, typFMWorkCentre.MinQuantity, sUOMID, decHoursNeededForFixedQTY,
                                                        _typBatchCard.Formula.Code, typFMWorkCentre._WorkCentre.Description, typShift.Code, clsShift.GetShiftWorkHours(typShift, typConnection)) & vbNewLine)
                 End If
             End If
