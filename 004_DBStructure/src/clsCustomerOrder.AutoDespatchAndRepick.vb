@@ -78,7 +78,7 @@ Partial Public Class clsCustomerOrder
     End Sub
     Private Function AutoDespatch(lCustomerOrderID As Long, typConnection As IConnectionVars, typRePriceConsignment As IRepriceConsignment) As Boolean
         Try
-            Dim bsd As cls_CustomerOrderBatchDetail = Nothing
+            Dim typBatchDetail As cls_CustomerOrderBatchDetail = Nothing
             Dim typOrder As cls_CustomerOrder = Nothing
             Dim typOrderLine As cls_CustomerOrderLine = Nothing
             typOrder = GetCustomerOrder(lCustomerOrderID, typConnection)
@@ -117,14 +117,14 @@ Partial Public Class clsCustomerOrder
                     dvBatchDetails.RowFilter = "CustomerOrderLineID = " & typOrder.CustomerOrderLines(lLine).ID
                     For i As Integer = 0 To dvBatchDetails.Count - 1
                         With typOrder.CustomerOrderLines(lLine)
-                            bsd = clsCustomerOrderBatchDetail.Populate_CustomerOrderBatchDetail(dvBatchDetails, typConnection, i)
-                            .BatchDetailLines.Add(bsd)
-                            If bsd.PackageID > 0 Then
+                            typBatchDetail = clsCustomerOrderBatchDetail.Populate_CustomerOrderBatchDetail(dvBatchDetails, typConnection, i)
+                            .BatchDetailLines.Add(typBatchDetail)
+                            If typBatchDetail.PackageID > 0 Then
                                 ' Each distinct non-zero PackageID gets one package line. Zero
                                 ' means the batch detail has no package.
-                                If Not typOrder.PackageLines.Exists(Function(X) X.PackageID = bsd.PackageID) Then
+                                If Not typOrder.PackageLines.Exists(Function(X) X.PackageID = typBatchDetail.PackageID) Then
                                     typOrder.PackageLines.Add(New cls_CustomerOrderPackage)
-                                    typOrder.PackageLines(typOrder.PackageLines.Count - 1).PackageID = bsd.PackageID
+                                    typOrder.PackageLines(typOrder.PackageLines.Count - 1).PackageID = typBatchDetail.PackageID
                                 End If
                             End If
                         End With
