@@ -13,7 +13,7 @@ Partial Public Class clsCommonFunctions
         Dim sFieldName As String            'Connotes the field name that is currently being checked for length.
         Dim iLen As Integer                 'Connotes the field length that is currently being checked for length against your data.
         Dim eTrueFalseError As LANTAVIA.Enums.TrueFalseErrorType        'Returns an enumerator connoting a true, false or an error.
-        Dim sTargetLen As Integer           'Connotes the length of your data that is being compared to the database.
+        Dim iTargetLen As Integer           'Connotes the length of your data that is being compared to the database.
         Dim sTargetData As String           'Connotes your data that is being compared to the database.
 
         ' Starts True, so a table with no matching nvarchar columns, or no matching fields,
@@ -59,7 +59,7 @@ Partial Public Class clsCommonFunctions
                             ' fails.
                             If Len(objField.GetValue(objClass)) > iLen Then
                                 sTargetData = CStr(objField.GetValue(objClass))
-                                sTargetLen = Len(sTargetData)
+                                iTargetLen = Len(sTargetData)
                                 ' Once False it stays False, but later columns are still checked
                                 ' so each over-length field gets its own message.
                                 bFieldLengthOK = False
@@ -68,10 +68,10 @@ Partial Public Class clsCommonFunctions
                                 ' as an exception instead of a message box; both carry table,
                                 ' column, limit, actual length and the value.
                                 If typConnection.chlHandler.SuppressMessages Then
-                                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, New Exception(typConnection.chlHandler.GetMLMessage("stdFieldLength", New String() {sTableName, sFieldName, CStr(iLen), CStr(sTargetLen), sTargetData})), MsgBoxStyle.Critical)
+                                    typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, New Exception(typConnection.chlHandler.GetMLMessage("stdFieldLength", New String() {sTableName, sFieldName, CStr(iLen), CStr(iTargetLen), sTargetData})), MsgBoxStyle.Critical)
                                 Else
                                     'This Else clause is also found in the generic save function for the appropriate field.
-                                    typConnection.chlHandler.MLMsg_Handler("stdFieldLength", MsgBoxStyle.Exclamation, New String() {sTableName, sFieldName, CStr(iLen), CStr(sTargetLen), sTargetData})
+                                    typConnection.chlHandler.MLMsg_Handler("stdFieldLength", MsgBoxStyle.Exclamation, New String() {sTableName, sFieldName, CStr(iLen), CStr(iTargetLen), sTargetData})
                                 End If
                                 ' Leaves only the field loop; the outer loop continues with the
                                 ' next column.
