@@ -59,7 +59,7 @@ Partial Public Class clsCommonFunctions
         'Validates an Australian Business Number (ABN)
 
         Try
-            Dim sNextABN As Double
+            Dim dNextABN As Double
             Dim dABNfactor(10) As Double
             Dim dSum As Double
 
@@ -98,14 +98,14 @@ Partial Public Class clsCommonFunctions
             dABNfactor(10) = 19
 
             For i As Integer = 0 To sABN.Length - 1
-                sNextABN = Val(sABN.Substring(i, 1))
-                If i = 0 And sNextABN <> 0 Then
-                    sNextABN -= 1.0
+                dNextABN = Val(sABN.Substring(i, 1))
+                If i = 0 And dNextABN <> 0 Then
+                    dNextABN -= 1.0
                 End If
                 ' Each digit is weighted by its position; the first digit is reduced by one unless
                 ' it is zero. Example: 51824753556 gives 4×10 + 1×1 + 8×3 + 2×5 + 4×7 + 7×9 + 5×11
                 ' + 3×13 + 5×15 + 5×17 + 6×19 = 534 = 6×89, so it passes.
-                dSum = dSum + (dABNfactor(i) * sNextABN)
+                dSum = dSum + (dABNfactor(i) * dNextABN)
             Next
 
             ' A number is accepted only when the weighted sum divides exactly by 89. The sum of 11
