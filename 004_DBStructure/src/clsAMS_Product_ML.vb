@@ -173,12 +173,12 @@ Public Class clsAMS_Product_ML
             ' A result of -1 means the query failed, 0 means rows were found and 1 means none
             ' were. Any other value leaves the result False.
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dbsDataSet)
-                Case -1
+                Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                     bReturn = False
-                Case 0
+                Case TrueFalseErrorType.False
                     bReturn = True
-                Case 1
+                Case TrueFalseErrorType.True
                     bReturn = False
             End Select
         Catch ex As Exception

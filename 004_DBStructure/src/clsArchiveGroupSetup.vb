@@ -18,9 +18,9 @@ Public Class clsArchiveGroupSetup
         Dim lstArchiveGroupSetups As New List(Of cls_ArchiveGroupSetup)
         Try
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
-                Case -1 'Error
+                Case TrueFalseErrorType.Error 'Error
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, vbCritical)
-                Case 0 'Data available
+                Case TrueFalseErrorType.False 'Data available
                     For Each myRow As DataRow In dtsDataset.Tables(0).Rows
                         Dim typCurrentArchiveGroupSetup As New cls_ArchiveGroupSetup
                         ' Only the two date columns are checked for NULL. A NULL in any other

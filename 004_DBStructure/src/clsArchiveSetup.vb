@@ -17,9 +17,9 @@ Public Class clsArchiveSetup
         Dim typArchiveSetup As New cls_ArchiveSetup
         Try
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
-                Case -1 'Error
+                Case TrueFalseErrorType.Error 'Error
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, vbCritical)
-                Case 0 'Data available
+                Case TrueFalseErrorType.False 'Data available
                     For Each myRow As DataRow In dtsDataset.Tables(0).Rows
 
                         typArchiveSetup.ID = myRow("ID")

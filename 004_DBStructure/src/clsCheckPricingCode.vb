@@ -180,14 +180,14 @@ Public Class clsCheckPricingCode : Implements IDisposable
             ' DatasetIsEmpty gives -1 on error, 0 when rows came back and 1 when none did. Here
             ' rows are problems, so only 1 passes.
             Select Case _typConnection.dbcConnector.DatasetIsEmpty(dstPricingEffectiveDate)
-                Case -1
+                Case TrueFalseErrorType.Error
                     ' error occurred, handle it
                     _typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, _typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
-                Case 0
+                Case TrueFalseErrorType.False
                     ' The count is the number of active effective dates without breaks, for
                     ' example 3 for three dates.
                     If _bSilentMode = False Then _typConnection.chlHandler.MLMsg_Handler("clsCheckPricingCode_4", MsgBoxStyle.Exclamation, {_typPricingCodeParam.Code, dstPricingEffectiveDate.Tables(0).Rows.Count})
-                Case 1
+                Case TrueFalseErrorType.True
                     ' the pricing code is linked properly
                     bRetVal = True
             End Select

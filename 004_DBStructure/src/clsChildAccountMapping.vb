@@ -384,7 +384,7 @@ Public Class clsChildAccountMapping
             dstData = typConnection.dbcConnector.GetDataSet(sSQL)
             ' When DatasetIsEmpty returns -1 the view has no table. Populate then takes its error
             ' branch and an empty mapping is returned. Only the first matching row is used.
-            If typConnection.dbcConnector.DatasetIsEmpty(dstData) <> -1 Then
+            If typConnection.dbcConnector.DatasetIsEmpty(dstData) <> TrueFalseErrorType.Error Then
                 dtvData = New DataView(dstData.Tables(0))
             End If
             typReturn = Populate_ChildAccountMapping(dtvData, typConnection)

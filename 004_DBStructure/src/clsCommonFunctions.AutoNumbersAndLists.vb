@@ -260,12 +260,12 @@ Partial Public Class clsCommonFunctions
             ' -1 is treated as a database error and 1 as no result; both return an empty string,
             ' and only 0 reads the first cell.
             Select Case typConnection.dbcConnector.DatasetIsEmpty(ds)
-                Case -1
+                Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
                     Return ""
-                Case 1
+                Case TrueFalseErrorType.True
                     Return ""
-                Case 0
+                Case TrueFalseErrorType.False
                     sNextNumber = ds.Tables(0).Rows(0).Item(0)
                     ' Text comparison is enough here because both values share the prefix, the
                     ' fixed-width zero-padded series and the suffix; _sMinNumber is the value

@@ -499,12 +499,12 @@ Partial Public Class clsCommonFunctions
             ' DatasetIsEmpty is read here as -1 for an error, 1 for empty and 0 for rows found. On
             ' a query error this returns True, so the caller treats the record as existing.
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataSet)
-                Case -1
+                Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
                     Return True
-                Case 1
+                Case TrueFalseErrorType.True
                     Return False
-                Case 0
+                Case TrueFalseErrorType.False
                     ' With several matches, only the first row's ID is returned.
                     lExistID = dtsDataSet.Tables(0).Rows(0)("ID")
                     Return True

@@ -125,11 +125,11 @@ Partial Public Class clsCommonFunctions
             ' A result of -1 means a database error and 1 means no rows. In both cases the ByRef
             ' outputs are left unchanged.
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dsLanguages)
-                Case -1
+                Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
 
                     Return dctFormats
-                Case 1
+                Case TrueFalseErrorType.True
                     Return dctFormats
             End Select
 
@@ -706,7 +706,7 @@ Partial Public Class clsCommonFunctions
                     End If
 
                 ' No user row for the ID gives an empty name.
-                Case Is = 1
+                Case Is = TrueFalseErrorType.True
                     'UserID is not specified, nothing is found in the DB
                     sName = ""
             End Select

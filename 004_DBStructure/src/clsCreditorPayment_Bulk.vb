@@ -56,7 +56,7 @@ Public Class clsCreditorPayment_Bulk
         Try
 
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
-                Case 0
+                Case TrueFalseErrorType.False
 
                     With dtsDataset.Tables(0).Rows(lRow)
 
@@ -92,7 +92,7 @@ Public Class clsCreditorPayment_Bulk
                         If IsDBNull(.Item("InvoiceDate")) = False Then typCreditorPayment_Bulk.InvoiceDate = CDate(.Item("InvoiceDate"))
 
                     End With
-                Case -1
+                Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, vbCritical)
             End Select
 
@@ -1037,8 +1037,8 @@ Public Class clsCreditorPayment_Bulk
             sSQL = "SELECT [PaymentNo] FROM FMS_CreditorPayment_Bulk WHERE [ID] = " & lCreditorPaymentID
             Dim dstDataset As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dstDataset)
-                Case 0 : sPaymentNo = dstDataset.Tables(0).Rows(0).Item("PaymentNo").ToString
-                Case -1
+                Case TrueFalseErrorType.False : sPaymentNo = dstDataset.Tables(0).Rows(0).Item("PaymentNo").ToString
+                Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, vbCritical)
             End Select
 
@@ -1059,8 +1059,8 @@ Public Class clsCreditorPayment_Bulk
             sSQL = "SELECT [FolioNo] FROM FMS_CreditorPayment_Bulk WHERE [ID] = " & lCreditorPaymentID
             Dim dstDataset As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dstDataset)
-                Case 0 : sFolioNo = dstDataset.Tables(0).Rows(0).Item("FolioNo").ToString
-                Case -1
+                Case TrueFalseErrorType.False : sFolioNo = dstDataset.Tables(0).Rows(0).Item("FolioNo").ToString
+                Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, vbCritical)
             End Select
 
