@@ -115,7 +115,7 @@ Partial Public Class clsCommonFunctions
 
     End Function
 
-    Public Shared Function LoadFormats(ByVal sParamName As String, ByRef lLastLanguageID As String, ByRef dteLastUpdated As DateTime, typConnection As IConnectionVars) As Dictionary(Of String, cls_Param)
+    Public Shared Function LoadFormats(ByVal sParamName As String, ByRef sLastLanguageID As String, ByRef dteLastUpdated As DateTime, typConnection As IConnectionVars) As Dictionary(Of String, cls_Param)
         Dim dctFormats As New Dictionary(Of String, cls_Param)
 
         Try
@@ -134,7 +134,7 @@ Partial Public Class clsCommonFunctions
             End Select
 
             ' Records the language in force when the formats were loaded.
-            lLastLanguageID = typConnection.chlHandler.Language.CurrentLanguageID
+            sLastLanguageID = typConnection.chlHandler.Language.CurrentLanguageID
 
             Dim pHelper As cls_Param
             Dim lPos As Integer
