@@ -658,8 +658,7 @@ Namespace DevExpress.XtraEditors
 
         Protected Overrides Function GetDisplayText(value As Object) As String
             If TypeOf value Is DateTime Then
-                Dim s = CType(value, DateTime).ToString(Properties.FormatString())
-                Return s
+                Return CType(value, DateTime).ToString(Properties.FormatString())
             End If
             Return MyBase.GetDisplayText(value)
         End Function
