@@ -881,14 +881,14 @@ Namespace DevExpress.XtraGrid.Views.Base
             Dim cols = VisibleColumns.Where(Function(c) c.OptionsColumn.Printable).ToList()
             Dim sb As New Text.StringBuilder("{\rtf1\ansi ")
             Dim rowText = Function(cells As IEnumerable(Of String)) As String
-                              Dim sRow As New Text.StringBuilder("\trowd")
+                              Dim sbRow As New Text.StringBuilder("\trowd")
                               For k = 1 To cols.Count
-                                  sRow.Append("\cellx" & (k * 2000))
+                                  sbRow.Append("\cellx" & (k * 2000))
                               Next
                               For Each c In cells
-                                  sRow.Append(" " & RtfEscape(c) & "\cell")
+                                  sbRow.Append(" " & RtfEscape(c) & "\cell")
                               Next
-                              Return sRow.Append("\row ").ToString()
+                              Return sbRow.Append("\row ").ToString()
                           End Function
             sb.Append(rowText(cols.Select(Function(c) c.GetCaption)))
             For i = 0 To RowCount - 1
