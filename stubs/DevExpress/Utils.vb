@@ -368,8 +368,8 @@ Namespace DevExpress.Utils.Layout
     Public Class TablePanelColumn
         Public Sub New()
         End Sub
-        Public Sub New(ByVal eStyle As TablePanelEntityStyle, ByVal sWidth As Single)
-            Style = eStyle : Width = sWidth
+        Public Sub New(ByVal eStyle As TablePanelEntityStyle, ByVal sngWidth As Single)
+            Style = eStyle : Width = sngWidth
         End Sub
         Public Property Style As TablePanelEntityStyle = TablePanelEntityStyle.Relative
         Public Property Width As Single = 1
@@ -379,8 +379,8 @@ Namespace DevExpress.Utils.Layout
     Public Class TablePanelRow
         Public Sub New()
         End Sub
-        Public Sub New(ByVal eStyle As TablePanelEntityStyle, ByVal sHeight As Single)
-            Style = eStyle : Height = sHeight
+        Public Sub New(ByVal eStyle As TablePanelEntityStyle, ByVal sngHeight As Single)
+            Style = eStyle : Height = sngHeight
         End Sub
         Public Property Style As TablePanelEntityStyle = TablePanelEntityStyle.Absolute
         Public Property Height As Single = 26
