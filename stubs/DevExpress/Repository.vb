@@ -874,9 +874,9 @@ Namespace DevExpress.XtraEditors.Repository
         ''' <summary>Fills Items from DataSource, DisplayMember and ValueMember.</summary>
         Friend Sub SyncItemsFromDataSource()
             If DataSource Is Nothing Then Exit Sub
-            Dim tmp As New RepositoryItemLookUpEditBase With {.DataSource = DataSource}
+            Dim riSource As New RepositoryItemLookUpEditBase With {.DataSource = DataSource}
             _items.Clear()
-            For Each r In tmp.GetRows()
+            For Each r In riSource.GetRows()
                 _items.Add(New CheckedListBoxItem(RepositoryItemLookUpEditBase.GetField(r, ValueMember), Convert.ToString(RepositoryItemLookUpEditBase.GetField(r, DisplayMember))))
             Next
         End Sub
