@@ -131,9 +131,9 @@ Friend Class PageRenderer
         Return Nothing
     End Function
 
-    Private Shared Function Num(ByVal xmlNode As XmlNode, ByVal dDefault As Single, ByVal ParamArray sNames() As String) As Single
+    Private Shared Function Num(ByVal xmlNode As XmlNode, ByVal sngDefault As Single, ByVal ParamArray sNames() As String) As Single
         Dim sValue As String = Attr(xmlNode, sNames)
-        If sValue Is Nothing OrElse sValue.Trim = "" Then Return dDefault
+        If sValue Is Nothing OrElse sValue.Trim = "" Then Return sngDefault
         Return CSng(Val(sValue))
     End Function
 
