@@ -435,7 +435,7 @@ Namespace DevExpress.XtraPrinting
         Public Sub New(ByVal iLeft As Integer, ByVal iRight As Integer, ByVal iTop As Integer, ByVal iBottom As Integer)
             Left = iLeft : Right = iRight : Top = iTop : Bottom = iBottom
         End Sub
-        Public Sub New(ByVal iLeft As Integer, ByVal iRight As Integer, ByVal iTop As Integer, ByVal iBottom As Integer, ByVal sDpi As Single)
+        Public Sub New(ByVal iLeft As Integer, ByVal iRight As Integer, ByVal iTop As Integer, ByVal iBottom As Integer, ByVal sngDpi As Single)
             Me.New(iLeft, iRight, iTop, iBottom)
         End Sub
         Public Property Left As Integer
