@@ -165,10 +165,10 @@ Friend Module SqlRewrites
 
 #Region "Batches"
 
-    Private ReadOnly _sStatementWords As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
+    Private ReadOnly _hsStatementWords As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
         "INSERT", "UPDATE", "DELETE", "DECLARE", "IF", "EXEC", "EXECUTE", "CREATE", "DROP", "ALTER",
         "TRUNCATE", "PRINT", "COMMIT", "ROLLBACK", "WHILE", "RETURN", "OPEN", "FETCH", "CLOSE", "DEALLOCATE", "RAISERROR"}
-    Private ReadOnly _sSetOptions As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
+    Private ReadOnly _hsSetOptions As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
         "NOCOUNT", "ANSI_NULLS", "ANSI_PADDING", "ANSI_WARNINGS", "QUOTED_IDENTIFIER", "IDENTITY_INSERT",
         "XACT_ABORT", "DATEFORMAT", "TRANSACTION", "ARITHABORT", "CONCAT_NULL_YIELDS_NULL", "LANGUAGE",
         "LOCK_TIMEOUT", "ROWCOUNT", "DEADLOCK_PRIORITY", "DATEFIRST"}
@@ -224,14 +224,14 @@ Friend Module SqlRewrites
                         iCaseDepth += 1
                     ElseIf sWord = "END" AndAlso iCaseDepth > 0 Then
                         iCaseDepth -= 1
-                    ElseIf _sStatementWords.Contains(sWord) Then
+                    ElseIf _hsStatementWords.Contains(sWord) Then
                         bBefore = Not ((sWord = "DELETE" OrElse sWord = "UPDATE") AndAlso (sPrev = "ON" OrElse sPrev = "FOR"))
                     ElseIf sWord = "SELECT" Then
                         bBefore = Not (sPrev = "UNION" OrElse sPrev = "ALL" OrElse sPrev = "EXCEPT" OrElse sPrev = "INTERSECT" OrElse sPrev = "AS" OrElse sPrev = "FOR" OrElse
                                        sFirst = "WITH" OrElse (sFirst = "INSERT" AndAlso Not bValues AndAlso Not bSelect))
                     ElseIf sWord = "SET" Then
                         ' UPDATE t SET @v = c = ..: the UPDATE's own SET.
-                        bBefore = (sNext.StartsWith("@") AndAlso Not (sFirst = "UPDATE" AndAlso Not bSet)) OrElse _sSetOptions.Contains(sNext)
+                        bBefore = (sNext.StartsWith("@") AndAlso Not (sFirst = "UPDATE" AndAlso Not bSet)) OrElse _hsSetOptions.Contains(sNext)
                         bSet = True
                     ElseIf sWord = "BEGIN" Then
                         bBefore = True
