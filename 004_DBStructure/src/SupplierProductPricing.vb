@@ -267,21 +267,21 @@ Public Class SupplierProductPricing
 
                     Select Case _lstPricingFields(i)
 
-                        Case 31
+                        Case enumPricingTableType.InventoryProduct
                             SetSearchField(typPricingSearch, "PricingTableID_" & i + 1, typPriceDetail.ProductID)
 
-                        Case 32
+                        Case enumPricingTableType.UnitOfMeasure
                             SetSearchField(typPricingSearch, "PricingTableID_" & i + 1, typPriceDetail.UnitOfMeasureID)
 
                         ' Type 2 is supplier and type 49 is product style. Any other type leaves
                         ' its slot unset.
-                        Case 2
+                        Case enumPricingTableType.Creditor
                             SetSearchField(typPricingSearch, "PricingTableID_" & i + 1, typPriceDetail.SupplierID)
 
-                        Case 49
+                        Case enumPricingTableType.ProductStyle
                             SetSearchField(typPricingSearch, "PricingTableID_" & i + 1, typPriceDetail.ProductStyleID)
 
-                        Case 21
+                        Case enumPricingTableType.ProductGroup
                             SetSearchField(typPricingSearch, "PricingTableID_" & i + 1, typPriceDetail.ProductGroupID)
 
                     End Select
