@@ -44,7 +44,7 @@ Public Class cls_MELNEREX_Report
     ''' all, so the default of 0 means AND.
     ''' </summary>
     <cls_Sync.Field(Sync:=True)>
-    Public OperatorType As e_OperatorType = 0
+    Public OperatorType As e_OperatorType = e_OperatorType.OperatorAND
 
     <cls_Sync.Field(Sync:=True, DependantClass:="Param.LANTAVIA_FORMS_TYPE")>
     Public TypeID As Long
@@ -357,9 +357,9 @@ Public Class cls_MELNEREX_Report
         Try
             Dim sOperator As String = ""
             Select Case Me.OperatorType
-                Case 0
+                Case e_OperatorType.OperatorAND
                     sOperator = " AND "
-                Case 1
+                Case e_OperatorType.OperatorOR
                     sOperator = " OR "
                 Case Else
                     sOperator = ""
