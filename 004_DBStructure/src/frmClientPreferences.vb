@@ -81,7 +81,7 @@ Public Class frmClientPreferences
             lblName.Text = _sGroupName
             ' The lock type ID is fetched before loading because LoadDataToForm and FormClosed
             ' both use it.
-            _lLockTypeID = clsParamVar.GetID(_typConnection, "RECORD_LOCK_TYPE", 265, LANTAVIA.Enums.ReturnTypes.NumField1, False)
+            _lLockTypeID = clsParamVar.GetID(_typConnection, "RECORD_LOCK_TYPE", LANTAVIA.Enums.eRecordLockType.ClientPreferences, LANTAVIA.Enums.ReturnTypes.NumField1, False)
             ' Only Edit mode with a positive group ID builds rows and takes the lock. Other modes
             ' show an empty panel, and FormClosed then has nothing to unlock.
             If _eMode = LANTAVIA.Enums.enumFormOpeningMode.Edit And _lGroupNameID > 0 Then
