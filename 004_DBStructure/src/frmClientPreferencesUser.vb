@@ -87,7 +87,7 @@ Public Class frmClientPreferencesUser
 
             ' Every lock call on this form uses record ID 0, so one lock covers the whole settings
             ' screen rather than individual rows.
-            _lLockTypeID = clsParamVar.GetID(_typConnection, "RECORD_LOCK_TYPE", 268, Enums.ReturnTypes.NumField1, False)
+            _lLockTypeID = clsParamVar.GetID(_typConnection, "RECORD_LOCK_TYPE", Enums.eRecordLockType.UserEditableClientPreferences, Enums.ReturnTypes.NumField1, False)
 
             ' Rows, values and the lock are only loaded in Edit mode. View and Entry open with an
             ' empty panel.
