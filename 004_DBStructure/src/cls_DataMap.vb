@@ -2173,9 +2173,9 @@ Public Class cls_DataMap
         'The new version needs to look at the rows and columns of the text file and set a dataset similarly
         'as per the XML to have 1 level per line up to a maximum to be decided upon
         Try
-            Dim b As Boolean = False
+            Dim bHasColumnHeadings As Boolean = False
             If typDataMapDef IsNot Nothing Then
-                b = typDataMapDef.SourceFileHasColumnHeadings
+                bHasColumnHeadings = typDataMapDef.SourceFileHasColumnHeadings
             End If
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(sCallerName, ex, MsgBoxStyle.Critical)
