@@ -572,19 +572,19 @@ Public Class cls_SyncConfig
         Get
             Dim retStr As String
             Dim rtsSpan As TimeSpan
-            Dim s As DateTimeOffset
+            Dim dtoSyncEnd As DateTimeOffset
             ' An unset DateTimeOffset equals Nothing, which is its default value. If no GET time
             ' was recorded, the POST time is used as the end point.
             If LastGetSyncDateTime = Nothing Then
-                s = LastPostSyncDateTime
+                dtoSyncEnd = LastPostSyncDateTime
             Else
-                s = LastGetSyncDateTime
+                dtoSyncEnd = LastGetSyncDateTime
             End If
 
             ' An end point earlier than the request time is treated as a sync still in progress,
             ' so the elapsed time is measured up to now.
-            If s >= SyncRequestDateTime Then
-                rtsSpan = s - SyncRequestDateTime
+            If dtoSyncEnd >= SyncRequestDateTime Then
+                rtsSpan = dtoSyncEnd - SyncRequestDateTime
             Else
                 ' DateTime.Now is converted to a DateTimeOffset with the local offset before the
                 ' subtraction.
