@@ -369,17 +369,17 @@ Public Class frmClientPreferencesUser
 
             Next
 
-            Dim btnControl As Control
+            Dim cntControl As Control
             ' Rows differ in width because the notes label auto-sizes. So every Panel in
             ' pnlControls is stretched to the widest row plus 2, and its inner panel is kept 2
             ' narrower to preserve the 1-pixel border.
-            For Each btnControl In pnlControls.Controls
-                If TypeOf btnControl Is Panel Then
+            For Each cntControl In pnlControls.Controls
+                If TypeOf cntControl Is Panel Then
 
-                    btnControl.Width = iMaxControlWidth + 2
-                    For Each pnlInnerPanel As Control In btnControl.Controls
+                    cntControl.Width = iMaxControlWidth + 2
+                    For Each pnlInnerPanel As Control In cntControl.Controls
                         If TypeOf pnlInnerPanel Is Panel Then
-                            pnlInnerPanel.Width = btnControl.Width - 2
+                            pnlInnerPanel.Width = cntControl.Width - 2
                         End If
                     Next
                 End If
@@ -482,7 +482,7 @@ Public Class frmClientPreferencesUser
 
             Dim sSQL As String = ""
             Dim dtsDataset As DataSet
-            Dim btnControl As Control
+            Dim cntControl As Control
             Dim lngReferenceTableID As Long
             Dim txtOutputText As LANTAVIA_DX_Controls.LANTAVIA_DX_Textbox_Advanced
             Dim dtReturn As DateTime
@@ -510,9 +510,9 @@ Public Class frmClientPreferencesUser
                             ' Saved rows are matched to controls by FieldName. A row whose
                             ' FieldName has no generated control is added to the list but not
                             ' displayed.
-                            btnControl = clsCommonFunctions.GetControlByName("txtDefault_" & .Rows(intRowCount)("FieldName").ToString, pnlControls, _typConnection)
-                            If Not IsNothing(btnControl) Then
-                                txtOutputText = CType(btnControl, LANTAVIA_DX_Controls.LANTAVIA_DX_Textbox_Advanced)
+                            cntControl = clsCommonFunctions.GetControlByName("txtDefault_" & .Rows(intRowCount)("FieldName").ToString, pnlControls, _typConnection)
+                            If Not IsNothing(cntControl) Then
+                                txtOutputText = CType(cntControl, LANTAVIA_DX_Controls.LANTAVIA_DX_Textbox_Advanced)
                                 txtOutputText.ID = Val(.Rows(intRowCount)("DefaultID").ToString)
 
                                 If txtOutputText.ParamName <> "" Then
@@ -538,16 +538,16 @@ Public Class frmClientPreferencesUser
 
                             End If
 
-                            btnControl = clsCommonFunctions.GetControlByName("chkHide_" & .Rows(intRowCount)("FieldName").ToString, pnlControls, _typConnection)
-                            If Not IsNothing(btnControl) Then
+                            cntControl = clsCommonFunctions.GetControlByName("chkHide_" & .Rows(intRowCount)("FieldName").ToString, pnlControls, _typConnection)
+                            If Not IsNothing(cntControl) Then
                                 ' Only a Hide value of 1 checks the box. Empty, null or any other
                                 ' value leaves it unchecked. Mandatory follows the same rule.
-                                CType(btnControl, LANTAVIA_DX_Controls.LANTAVIA_DX_Checkbox).Checked = (Val(.Rows(intRowCount)("Hide").ToString) = 1)
+                                CType(cntControl, LANTAVIA_DX_Controls.LANTAVIA_DX_Checkbox).Checked = (Val(.Rows(intRowCount)("Hide").ToString) = 1)
                             End If
 
-                            btnControl = clsCommonFunctions.GetControlByName("chkMandatory_" & .Rows(intRowCount)("FieldName").ToString, pnlControls, _typConnection)
-                            If Not IsNothing(btnControl) Then
-                                CType(btnControl, LANTAVIA_DX_Controls.LANTAVIA_DX_Checkbox).Checked = (Val(.Rows(intRowCount)("Mandatory").ToString) = 1)
+                            cntControl = clsCommonFunctions.GetControlByName("chkMandatory_" & .Rows(intRowCount)("FieldName").ToString, pnlControls, _typConnection)
+                            If Not IsNothing(cntControl) Then
+                                CType(cntControl, LANTAVIA_DX_Controls.LANTAVIA_DX_Checkbox).Checked = (Val(.Rows(intRowCount)("Mandatory").ToString) = 1)
                             End If
 
 
