@@ -312,7 +312,7 @@ Public Class SupplierProductPricing
             'in the long run based on each type of element of the same variable length.
             Dim lstValueTypes As New List(Of Integer)
             Dim iValueType As Integer
-            Dim iEnumTypeID As Long
+            Dim lEnumTypeID As Long
             Dim paramdetail As LANTAVIA.Entities.cls_Param =
                 _typConnection.prmParameters.GetParamClass("PRICING_CODE", lPricingCodeID)
 
@@ -322,7 +322,7 @@ Public Class SupplierProductPricing
                 If paramdetail.GetNumfield(k + 1) > 0 And k <> 9 Then
 
                     'get the enumeration type id for the pricing table
-                    iEnumTypeID =
+                    lEnumTypeID =
                         CType(clsParamVar.GetNumericValue(_typConnection,
                                                         "PRICING_TABLE",
                                                         ReturnTypes.ID,
@@ -332,7 +332,7 @@ Public Class SupplierProductPricing
                     'Based on the type found for this enumeration, add this type to the list.
                     iValueType = CInt(clsParamVar.GetEnum(_typConnection,
                                                         "PRICING_TABLE_TYPE_ENUM",
-                                                        iEnumTypeID, ReturnTypes.NumField1, False))
+                                                        lEnumTypeID, ReturnTypes.NumField1, False))
                     lstValueTypes.Add(iValueType)
 
                 Else
