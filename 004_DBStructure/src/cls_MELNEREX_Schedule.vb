@@ -161,7 +161,7 @@ Public Class cls_MELNEREX_Schedule
                     Using objEmailLog As New clsEmailLog.DataWizard(_typConnection)
 
                         Select Case row("TaskType")
-                            Case 38
+                            Case eTaskType.DataWizardReport
                                 ' Stamping the start first keeps other passes out through the
                                 ' 10-minute filter. Every exit after this point calls
                                 ' LogTask("end").
@@ -240,7 +240,7 @@ Public Class cls_MELNEREX_Schedule
 
                             ' A form is always emailed. Forms have no recipient check and no
                             ' export file.
-                            Case 39
+                            Case eTaskType.DataWizardForm
 
                                 Me.LogTask("start")
 
@@ -291,8 +291,8 @@ skipAlreadyRunning:
             Dim typNewTaskHeader As New cls_TaskHeader
             With typNewTaskHeader
                 Select Case row("TaskType")
-                    Case 38
-                    Case 39
+                    Case eTaskType.DataWizardReport
+                    Case eTaskType.DataWizardForm
                 End Select
                 .TaskScheduleID = row("TaskScheduleID")
                 ' TaskTypeID holds the report or form ID, not the task type.
