@@ -90,7 +90,7 @@ Public Class frmPricingMethodPriority
 
     Private Sub grdPricingMethodPriority_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles grdPricingMethodPriority.Resize
         Try
-            gcmlFunction.ResizeGrid(CType(grdPricingMethodPriority, DevExpress.XtraGrid.GridControl), grdPricingMethodPriority.ColIndex("Description"), 200)
+            gcmlFunction.ResizeGrid(grdPricingMethodPriority, grdPricingMethodPriority.ColIndex("Description"), 200)
 
         Catch ex As Exception
             _typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
