@@ -220,8 +220,7 @@ namespace LANTAVIA.Entities
 
             public object Clone()
             {
-                var myclass = this.MemberwiseClone();
-                return myclass;
+                return this.MemberwiseClone();
             }
         }
 
