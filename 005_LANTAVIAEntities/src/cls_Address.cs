@@ -74,9 +74,6 @@ namespace LANTAVIA.Entities
         /// </summary>
         public cls_Address Clone()
         {
-            // Create a new object to cvlone in
-            cls_Address objCloneObj = new cls_Address();
-            
             // Returns a clone of the object
             return (cls_Address)this.MemberwiseClone();
         }

@@ -62,9 +62,6 @@ namespace LANTAVIA.Entities
         
 		public cls_Email Clone()
 		{
-			// Create a new object to cvlone in
-			cls_Email m_objCloneObj = new cls_Email();
-			
 			// Returns a clone of the object
 			return (cls_Email)this.MemberwiseClone();
 		}

@@ -24,10 +24,8 @@ namespace LANTAVIA.Entities
         /// </summary>
         public cls_QA_PropertyValueLine Clone(bool bKeepValues)
         {
-            cls_QA_PropertyValueLine o = new cls_QA_PropertyValueLine();
-            // A shallow copy, so the strings are shared but can't be altered in place; the object
-            // from the line above is discarded.
-            o = (cls_QA_PropertyValueLine)this.MemberwiseClone();
+            // A shallow copy, so the strings are shared but can't be altered in place.
+            cls_QA_PropertyValueLine o = (cls_QA_PropertyValueLine)this.MemberwiseClone();
             o.ID = 0;
             if (!bKeepValues)
             {

@@ -136,8 +136,7 @@ namespace LANTAVIA.Entities
         /// </summary>
         public object Clone()
         {
-            var myclass = new cls_TMS_ConsignmentLine();
-            myclass = (cls_TMS_ConsignmentLine)this.MemberwiseClone();
+            var myclass = (cls_TMS_ConsignmentLine)this.MemberwiseClone();
             // The copy gets new lists holding each element's Clone() result.
             myclass.CNItemLines = this.CNItemLines.ConvertAll(x => (cls_TMS_CNItemLine)x.Clone()).ToList();
             myclass.CNItemDetail = this.CNItemDetail.ConvertAll(x => (cls_TMS_CNItemDetail)x.Clone()).ToList();

@@ -62,10 +62,9 @@ namespace LANTAVIA.Entities
         /// </summary>
         public cls_VALLATRO_BatchCardCompletion Clone()
         {
-            cls_VALLATRO_BatchCardCompletion f = new cls_VALLATRO_BatchCardCompletion();
             // MemberwiseClone copies all fields, including the CompletionParts reference that the
             // next step replaces.
-            f = (cls_VALLATRO_BatchCardCompletion)MemberwiseClone();
+            cls_VALLATRO_BatchCardCompletion f = (cls_VALLATRO_BatchCardCompletion)MemberwiseClone();
 
             // # Completion Parts
             f.CompletionParts = [];
