@@ -109,19 +109,19 @@ namespace LANTAVIA.Entities {
         public string SubTotalString {
             get => LANTAVIA.clsNumbers.FormatCurrency(System.Convert.ToDecimal(SubTotal), 2, 2);
             // Val ignores culture and returns 0 for text that does not start with a number.
-            set { SubTotal = System.Convert.ToDouble(Microsoft.VisualBasic.Conversion.Val(value.Replace("$", "").Replace(",", ""))); PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("SubTotalString")); }
+            set { SubTotal = Microsoft.VisualBasic.Conversion.Val(value.Replace("$", "").Replace(",", "")); PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("SubTotalString")); }
         }
 
         [Bindable(true)]
         public string TaxString {
             get => LANTAVIA.clsNumbers.FormatCurrency(System.Convert.ToDecimal(Tax), 2, 2);
-            set { Tax = System.Convert.ToDouble(Microsoft.VisualBasic.Conversion.Val(value.Replace("$", "").Replace(",", ""))); PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("TaxString")); }
+            set { Tax = Microsoft.VisualBasic.Conversion.Val(value.Replace("$", "").Replace(",", "")); PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("TaxString")); }
         }
 
         [Bindable(true)]
         public string TotalAmountString {
             get => LANTAVIA.clsNumbers.FormatCurrency(System.Convert.ToDecimal(_dblTotalAmount), 2, 2);
-            set { TotalAmount = System.Convert.ToDouble(Microsoft.VisualBasic.Conversion.Val(value.Replace("$", "").Replace(",", ""))); PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("TotalAmountString")); }
+            set { TotalAmount = Microsoft.VisualBasic.Conversion.Val(value.Replace("$", "").Replace(",", "")); PropertyChanged?.Invoke(this, new PropertyChangedEventArgs("TotalAmountString")); }
         }
 
         [Bindable(true)]
