@@ -1,8 +1,8 @@
 namespace LANTAVIA.Enums
 {
     /// <summary>
-    /// How a charge type turns weight and cubic into a chargeable weight. The first commit gives
-    /// only the names (cls_TMS_Consignment.GetTotalWeight); the numbers here are this file's own.
+    /// How a charge type turns weight and cubic into a chargeable weight. Callers use only the
+    /// names (cls_TMS_Consignment.GetTotalWeight); the numbers here are this file's own.
     /// </summary>
     public enum eChargeTypePricingMethod
     {
