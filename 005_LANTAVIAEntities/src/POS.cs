@@ -157,7 +157,7 @@ namespace LANTAVIA.Entities
         public object UpdateAttribute(string Name, Font Value, long ReferenceID)
         {
             var fontStyleValue = (int)Value.Style;
-            var Value_1 = Value.Name.ToString() + "|" + Value.SizeInPoints.ToString() + "|" + fontStyleValue.ToString();
+            var fontAttributeValue = Value.Name.ToString() + "|" + Value.SizeInPoints.ToString() + "|" + fontStyleValue.ToString();
             var attribute = AttributeList.ToList().Where(f => (f.AttributeName ?? "") == (Name ?? "")).FirstOrDefault();
 
             if (attribute == null)
@@ -165,7 +165,7 @@ namespace LANTAVIA.Entities
                 var newAttribute = new cls_POSAttribute
                 {
                     AttributeName = Name,
-                    AttributeValue = Value_1,
+                    AttributeValue = fontAttributeValue,
                     ReferenceID = ReferenceID,
                     ReferenceTypeID = ReferenceTypeID,
                     Changed = true,
@@ -175,9 +175,9 @@ namespace LANTAVIA.Entities
             }
             else
             {
-                if ((attribute.AttributeValue ?? "") != (Value_1 ?? ""))
+                if ((attribute.AttributeValue ?? "") != (fontAttributeValue ?? ""))
                 {
-                    attribute.AttributeValue = Value_1;
+                    attribute.AttributeValue = fontAttributeValue;
                     attribute.Changed = true;
                 }
             }
