@@ -28,13 +28,13 @@ public class clsAttributeResults
 
         // Uses dynamic, so obj must offer GetCustomAttributes, such as a Type or PropertyInfo;
         // passing another object throws at runtime.
-        foreach (object jj in ((dynamic)obj).GetCustomAttributes(true))
+        foreach (object attribute in ((dynamic)obj).GetCustomAttributes(true))
         {
             // Matches on the type name only, so any attribute class named CompareAttribute passes
             // this test, and the cast after it throws if it is not this one.
-            if (jj.GetType().Name == "CompareAttribute")
+            if (attribute.GetType().Name == "CompareAttribute")
             {
-                if (((CompareAttribute)jj).Ignore)
+                if (((CompareAttribute)attribute).Ignore)
                 {
                     return true;
                 }
