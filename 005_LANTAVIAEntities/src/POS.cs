@@ -157,7 +157,7 @@ namespace LANTAVIA.Entities
         public object UpdateAttribute(string Name, Font Value, long ReferenceID)
         {
             var fontStyleValue = (int)Value.Style;
-            var fontAttributeValue = Value.Name.ToString() + "|" + Value.SizeInPoints.ToString() + "|" + fontStyleValue.ToString();
+            var fontAttributeValue = Value.Name + "|" + Value.SizeInPoints.ToString() + "|" + fontStyleValue.ToString();
             var attribute = AttributeList.ToList().Where(f => (f.AttributeName ?? "") == (Name ?? "")).FirstOrDefault();
 
             if (attribute == null)
