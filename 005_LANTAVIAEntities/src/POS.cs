@@ -234,13 +234,13 @@ namespace LANTAVIA.Entities
         {
             get
             {
-                String x = Sequence.ToString() + ". ";
-                x = x + ClickFunction;
+                String description = Sequence.ToString() + ". ";
+                description = description + ClickFunction;
                 if (!String.IsNullOrEmpty(ApplyToObject))
                 {
-                    x = x + " (" + ApplyToObject + ")";
+                    description = description + " (" + ApplyToObject + ")";
                 }
-                return x;
+                return description;
             }
         }
 
