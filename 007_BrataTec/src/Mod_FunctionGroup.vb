@@ -152,7 +152,7 @@ Module Mod_FunctionGroup
 				 .SearchKey = _FunctionGroup.ID,
 				 .SearchType = SearchFunctionGroup_Types.ID
 				 }, False, _FunctionGroup.ML.LanguageID, True)
-					Case 0
+					Case TrueFalseErrorType.False
 						' Before a new translation is added, its code is checked against base
 						' codes and against translations in the current language only.
 						Select Case IsFunctionGroupExist(New SearchFunctionGroup_OptionTypes With {
@@ -169,10 +169,10 @@ Module Mod_FunctionGroup
 								gchlHandler.MLMsg_Handler("frmFunctionGroup_7", MsgBoxStyle.Exclamation)
 								Return False
 						End Select
-					Case 1
+					Case TrueFalseErrorType.True
 						sSQL = GetSQL_Update_FunctionGroup_ML(_FunctionGroup) & vbCrLf
 
-					Case -1
+					Case TrueFalseErrorType.Error
 						Return False
 				End Select
 
