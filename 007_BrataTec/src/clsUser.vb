@@ -992,17 +992,17 @@ Public Class clsUser
 
     Public Shared Function GetUser(ByVal lUserID As Long) As cls_User
 
-        Dim typAsset As New cls_User
+        Dim typUser As New cls_User
 
         Try
 
-            typAsset = GetUser(" WHERE [ID] = " & CStr(lUserID))
+            typUser = GetUser(" WHERE [ID] = " & CStr(lUserID))
         Catch ex As Exception
             gchlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, Microsoft.VisualBasic.MsgBoxStyle.Critical)
 
         End Try
 
-        Return typAsset
+        Return typUser
     End Function
 
     Public Shared Function GetUser(ByVal sSearchClause As String) As cls_User
