@@ -228,22 +228,22 @@ Public Class frmUserGroup
 
     Private Sub btnAddFunctGroup_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAddFunctGroup.Click
         Try
-            Dim x As frmFunctionGroup_ListBox, y As DialogResult
-            x = gchlHandler.ApplicationObject.GetForm("mnuFunctionGroup_Listbox")
-            y = x.ShowDialog(Me)
-            If y <> Windows.Forms.DialogResult.OK Then Exit Sub
+            Dim frmListbox As frmFunctionGroup_ListBox, dlgResult As DialogResult
+            frmListbox = gchlHandler.ApplicationObject.GetForm("mnuFunctionGroup_Listbox")
+            dlgResult = frmListbox.ShowDialog(Me)
+            If dlgResult <> Windows.Forms.DialogResult.OK Then Exit Sub
 
             ' Exits both when the group is already listed and when the check failed with ERROR_.
-            If Me.IsFunctionBelongToGroup(x.ID) <> TrueFalseErrorType.FALSE Then Exit Sub
+            If Me.IsFunctionBelongToGroup(frmListbox.ID) <> TrueFalseErrorType.FALSE Then Exit Sub
             ' Append in the treelist
             Dim aryData As Object, Node As LANTAVIA_DX_TreeListNode
-            aryData = New Object() {x.Code}
+            aryData = New Object() {frmListbox.Code}
             Node = New LANTAVIA_DX_TreeListNode
             Node = tlFunctionGroup.AppendNode(aryData, -1)
             Node.StateImageIndex = LANTAVIA_DX_Menu.IconIndex.FunctionGroup
             ' Tag holds the ID. The duplicate check, save and change detection all read it from
             ' here.
-            Node.Tag = x.ID
+            Node.Tag = frmListbox.ID
             Node.CheckState = CheckState.Unchecked
 
         Catch ex As Exception
@@ -265,20 +265,20 @@ Public Class frmUserGroup
 
     Private Sub btnAdd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAdd.Click
         Try
-            Dim x As frmUserListBox, y As DialogResult
-            x = gchlHandler.ApplicationObject.GetForm("mnuuserlistbox")
-            y = x.ShowDialog(Me)
-            If y <> Windows.Forms.DialogResult.OK Then Exit Sub
+            Dim frmListbox As frmUserListBox, dlgResult As DialogResult
+            frmListbox = gchlHandler.ApplicationObject.GetForm("mnuuserlistbox")
+            dlgResult = frmListbox.ShowDialog(Me)
+            If dlgResult <> Windows.Forms.DialogResult.OK Then Exit Sub
 
             ' Exits both when the user is already a member and when the check failed with ERROR_.
-            If Me.IsUserBelongToGroup(x.ID) <> TrueFalseErrorType.FALSE Then Exit Sub
+            If Me.IsUserBelongToGroup(frmListbox.ID) <> TrueFalseErrorType.FALSE Then Exit Sub
             ' Append in the treelist
             Dim aryData As Object, Node As LANTAVIA_DX_TreeListNode
-            aryData = New Object() {x.Code}
+            aryData = New Object() {frmListbox.Code}
             Node = New LANTAVIA_DX_TreeListNode
             Node = tlMembers.AppendNode(aryData, -1)
             Node.StateImageIndex = LANTAVIA_DX_Menu.IconIndex.Member
-            Node.Tag = x.ID
+            Node.Tag = frmListbox.ID
             Node.CheckState = CheckState.Indeterminate
 
         Catch ex As Exception
