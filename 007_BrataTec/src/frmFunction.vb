@@ -125,14 +125,14 @@ Public Class frmFunction
                 'edit function
                 Dim objFunction As LANTAVIA.Entities.cls_Function
                 ' Declared as Object, so the property sets below are late-bound.
-                Dim frmFrmSecFunc As Object = New frmFunctionItem
+                Dim frmItem As Object = New frmFunctionItem
                 objFunction = CType(_lstFunctions(_ndeFocusedNode.Tag), LANTAVIA.Entities.cls_Function)
 
-                frmFrmSecFunc.WebMode = _bWebMode
-                frmFrmSecFunc.Mode = LANTAVIA.Enums.enumFormOpeningMode.Edit
-                frmFrmSecFunc.FunctionClass = objFunction
-                Call gchlHandler.MultiLingualObject.ChangeLanguage(frmFrmSecFunc)
-                frmFrmSecFunc.ShowDialog()
+                frmItem.WebMode = _bWebMode
+                frmItem.Mode = LANTAVIA.Enums.enumFormOpeningMode.Edit
+                frmItem.FunctionClass = objFunction
+                Call gchlHandler.MultiLingualObject.ChangeLanguage(frmItem)
+                frmItem.ShowDialog()
 
                 'update description
                 _ndeFocusedNode.SetValue(0, objFunction.Description)
@@ -170,15 +170,15 @@ Public Class frmFunction
         GetNewNode = New LANTAVIA.Entities.cls_Function
         Try
             Dim objNode As New LANTAVIA.Entities.cls_Function
-            Dim frmFrmSecFunc As Object = New frmFunctionItem
-            frmFrmSecFunc.Mode = LANTAVIA.Enums.enumFormOpeningMode.AddNew
+            Dim frmItem As Object = New frmFunctionItem
+            frmItem.Mode = LANTAVIA.Enums.enumFormOpeningMode.AddNew
             ' The dialog is given the object that this function returns, so on OK the caller
             ' receives what the dialog filled in.
-            frmFrmSecFunc.FunctionClass = GetNewNode
-            frmFrmSecFunc.WebMode = _bWebMode
+            frmItem.FunctionClass = GetNewNode
+            frmItem.WebMode = _bWebMode
             Dim nRslt As DialogResult
-            Call gchlHandler.MultiLingualObject.ChangeLanguage(frmFrmSecFunc)
-            nRslt = frmFrmSecFunc.ShowDialog
+            Call gchlHandler.MultiLingualObject.ChangeLanguage(frmItem)
+            nRslt = frmItem.ShowDialog
             If nRslt = DialogResult.OK Then
                 ' The ID is set only on OK. It becomes the node Tag and the key into
                 ' _lstFunctions.
