@@ -359,8 +359,8 @@ Public Class frmLogViewer
     ''' <remarks></remarks>
     Private Sub ShowDetail()
         Try
-            Dim frmTMP As New frmLogDetail
-            With frmTMP
+            Dim frmDetail As New frmLogDetail
+            With frmDetail
                 .LogInfo = GetLogInfo()
                 .frmParentObject = Me
                 ' Modal, so the list cannot be refreshed or deleted from while the detail dialog
