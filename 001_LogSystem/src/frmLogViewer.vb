@@ -163,23 +163,23 @@ Public Class frmLogViewer
     ''' <remarks></remarks>
     Private Sub ResizeListview()
         Try
-            Dim lngTotalWidth As Integer = 0
+            Dim iTotalWidth As Integer = 0
             With lvwListing
 
                 For iCount As Integer = 0 To .Columns.Count - 1
-                    lngTotalWidth += .Columns(iCount).Width
+                    iTotalWidth += .Columns(iCount).Width
                 Next
 
                 ' Leaves room for a vertical scroll bar plus a small margin, so filling the width
                 ' does not cause horizontal scrolling.
-                lngTotalWidth += SystemInformation.VerticalScrollBarWidth + 4
+                iTotalWidth += SystemInformation.VerticalScrollBarWidth + 4
 
                 ' Only column 2 is widened, to take up the spare width. For example, columns
                 ' totalling 600 plus a 17 pixel scroll bar plus 4 gives 621; in a list 870 wide,
                 ' column 2 grows by 249. The column never shrinks, and fewer than three columns
                 ' leaves the widths as they are.
-                If .Width > lngTotalWidth And .Columns.Count > 2 Then
-                    .Columns(2).Width += .Width - lngTotalWidth
+                If .Width > iTotalWidth And .Columns.Count > 2 Then
+                    .Columns(2).Width += .Width - iTotalWidth
                 End If
 
             End With
