@@ -1130,14 +1130,14 @@ Public Class clsServer
     ''' </summary>
     Private Sub ProcessServerQueue(ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars)
         Try
-            Dim typCustomerRePriceList As List(Of cls_ServerQueue)
+            Dim lstRePriceList As List(Of cls_ServerQueue)
             ' The returned list holds the documents to reprice; Nothing or an empty list means
             ' there is nothing to do.
-            typCustomerRePriceList = DBStructure.clsServerQueue.ProcessQueue(typConnection, Me, True)
-            If Not typCustomerRePriceList Is Nothing Then
-                If typCustomerRePriceList.Count > 0 Then
+            lstRePriceList = DBStructure.clsServerQueue.ProcessQueue(typConnection, Me, True)
+            If Not lstRePriceList Is Nothing Then
+                If lstRePriceList.Count > 0 Then
                     ' New reprice for customer orders
-                    RePriceDocuments(typCustomerRePriceList, typConnection)
+                    RePriceDocuments(lstRePriceList, typConnection)
                 End If
             End If
             ' The connection is closed and disposed here. When its connector is already
