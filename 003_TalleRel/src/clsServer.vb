@@ -713,7 +713,7 @@ Public Class clsServer
                             AddHandler typPOD.ProcessingComplete, AddressOf Me.ProcessPickupQueueFinished
                             ' Simple and advanced pickups both send reprice requests to
                             ' POPRepriceConsignments; deliveries use PODRepriceConsignments.
-                            AddHandler typPOD.ConsignmentRepriceRequired, AddressOf Me.POPRepriceConsignments    ' RPTFIXES
+                            AddHandler typPOD.ConsignmentRepriceRequired, AddressOf Me.POPRepriceConsignments
                             TMSThread.Start(typNewConnection)
                         End If
                     End If
@@ -730,7 +730,7 @@ Public Class clsServer
                             Dim typPOP As New DBStructure.clsTMSPOP
                             Dim TMSThread As New System.Threading.Thread(AddressOf typPOP.StartProcessPDAPickups)
                             _bagCurrentRunningThreads.Add(TMSThread)
-                            AddHandler typPOP.ConsignmentRepriceRequired, AddressOf Me.POPRepriceConsignments    ' RPTFIXES
+                            AddHandler typPOP.ConsignmentRepriceRequired, AddressOf Me.POPRepriceConsignments
                             AddHandler typPOP.ProcessingComplete, AddressOf Me.ProcessPOPQueueFinished
                             TMSThread.Start(typNewConnection)
                         End If
@@ -749,7 +749,7 @@ Public Class clsServer
                             Dim typPOD As New DBStructure.clsTMSPOD
                             Dim TMSThread As New System.Threading.Thread(AddressOf typPOD.StartProcessPDADeliveries)
                             _bagCurrentRunningThreads.Add(TMSThread)
-                            AddHandler typPOD.ConsignmentRepriceRequired, AddressOf Me.PODRepriceConsignments    ' RPTFIXES
+                            AddHandler typPOD.ConsignmentRepriceRequired, AddressOf Me.PODRepriceConsignments
                             AddHandler typPOD.ProcessingComplete, AddressOf Me.ProcessDeliveryQueueFinished
                             TMSThread.Start(typNewConnection)
                         End If
@@ -1204,7 +1204,7 @@ Public Class clsServer
         Try
             Dim typStockOrderPricing As DBStructure.StockOrder = Nothing
             Dim typCustomerOrderPricing As DBStructure.CustomerOrder = Nothing
-            Dim typConsignmentPricing As DBStructure.clsConsignmentPricing = Nothing    ' RPTFIXES
+            Dim typConsignmentPricing As DBStructure.clsConsignmentPricing = Nothing
             If lstRePriceList.Count > 0 Then
                 For Each typDocumentToReprice In lstRePriceList
                     If typDocumentToReprice.ReferenceTypeEnum = eServerQueueReferenceType.eStockOrder Then
@@ -1221,9 +1221,9 @@ Public Class clsServer
                     End If
                     If typDocumentToReprice.ReferenceTypeEnum = eServerQueueReferenceType.eConsignment Then
                         If typConsignmentPricing Is Nothing Then
-                            typConsignmentPricing = DBStructure.clsPricingInstance.GetConsignmentPricing(typConnection) ' RPTFIXES
+                            typConsignmentPricing = DBStructure.clsPricingInstance.GetConsignmentPricing(typConnection)
                         End If
-                        RepriceConsignment(typDocumentToReprice.ReferenceID, typConnection, typConsignmentPricing) ' RPTFIXES
+                        RepriceConsignment(typDocumentToReprice.ReferenceID, typConnection, typConsignmentPricing)
                     End If
                     If typDocumentToReprice.ReferenceTypeEnum = eServerQueueReferenceType.eSalesOrder Then
                         RePriceSalesorder(typDocumentToReprice.ReferenceID, typConnection)
@@ -1286,7 +1286,7 @@ Public Class clsServer
             DBStructure.clsConsignmentLine.GetConsignmentLines(typConsignment, typConnection)
             DBStructure.clsConsignmentExtraCharge.GetConsignmentExtraCharges(typConsignment, typConnection)
             'Price the consignment
-            If typConsignment.MultiLoadParentConsignmentID > 0 Then ' RPTFIXES
+            If typConsignment.MultiLoadParentConsignmentID > 0 Then
                 typPricing.PopulateCostWeight(typConsignment)
             Else
                 typPricing.Calculate(typConsignment)
