@@ -120,7 +120,7 @@ Public Class frmFunctionGroup_ListBox
         End Try
     End Sub
 
-    Private Sub frmConsignmentListing_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmFunctionGroup_ListBox_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             Initialise()
         Catch exp As Exception

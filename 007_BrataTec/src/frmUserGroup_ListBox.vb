@@ -100,7 +100,7 @@ Public Class frmUserGroup_ListBox
             gchlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
     End Sub
-    Private Sub frmConsignmentListing_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmUserGroup_ListBox_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         Try
             Initialise()

@@ -153,7 +153,7 @@ Public Class frmUserListBox
     End Sub
 #End Region
 
-    Private Sub frmConsignmentListing_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub frmUserListBox_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Try
             ' Initialise runs before a column is hidden, so the grid is set up first.
             Initialise()
