@@ -382,12 +382,12 @@ Public Class frmLogViewer
         Try
             With lvwListing
                 If .Items.Count > 0 Then
-                    Dim lngRowID As Integer = .SelectedItems(0).Index
+                    Dim iRowIndex As Integer = .SelectedItems(0).Index
                     ' Clears the selection first so that only one row is selected after moving.
                     .SelectedItems.Clear()
-                    If lngRowID < .Items.Count - 1 Then
+                    If iRowIndex < .Items.Count - 1 Then
                         ' At the last row no new row is selected.
-                        .Items(lngRowID + 1).Selected = True
+                        .Items(iRowIndex + 1).Selected = True
                     End If
                 End If
             End With
@@ -407,11 +407,11 @@ Public Class frmLogViewer
         Try
             With lvwListing
                 If .Items.Count > 0 Then
-                    Dim lngRowID As Integer = .SelectedItems(0).Index
+                    Dim iRowIndex As Integer = .SelectedItems(0).Index
                     .SelectedItems.Clear()
-                    If lngRowID > 0 Then
+                    If iRowIndex > 0 Then
                         ' At the first row no new row is selected.
-                        .Items(lngRowID - 1).Selected = True
+                        .Items(iRowIndex - 1).Selected = True
                     End If
                 End If
             End With
