@@ -45,7 +45,7 @@ Public Class frmServerConfig_MultiSQLServer
 
             '' Load inifile values
             If _iniFileProcessor.LoadIniFile(_typServerInfo, False, True) Then
-                Me.LoadClssToForm()
+                Me.LoadClassToForm()
             Else
                 ' Application.Exit does not end this method, so Exit Sub stops the rest of Load
                 ' from running.
@@ -54,7 +54,7 @@ Public Class frmServerConfig_MultiSQLServer
             End If
 
             If strServerName <> "" Then
-                ' LoadClssToForm filled this box from the loaded values, so the supplied name is
+                ' LoadClassToForm filled this box from the loaded values, so the supplied name is
                 ' put back.
                 txtServerName.Text = strServerName
             End If
@@ -151,7 +151,7 @@ Public Class frmServerConfig_MultiSQLServer
     ''' <summary>
     ''' Loads all the control values from the setup class to the form
     ''' </summary>
-    Private Sub LoadClssToForm()
+    Private Sub LoadClassToForm()
         Try
             With _typServerInfo
                 '' Main settings
