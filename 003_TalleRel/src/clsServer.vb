@@ -692,7 +692,7 @@ Public Class clsServer
                         ' Start, so a quick finish still clears the flag.
                         Dim TMSThread As New System.Threading.Thread(AddressOf typManifest.StartProcessPDA_ManifestQueue)
                         _bagCurrentRunningThreads.Add(TMSThread)
-                        AddHandler typManifest.ProcessingComplete, AddressOf Me.ProcesManifestQueueFinished
+                        AddHandler typManifest.ProcessingComplete, AddressOf Me.ProcessManifestQueueFinished
                         TMSThread.Start(typNewConnection)
                     End If
                 End If
@@ -931,7 +931,7 @@ Public Class clsServer
 
     End Sub
 
-    Private Sub ProcesManifestQueueFinished(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ProcessManifestQueueFinished(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
 
             ' Handlers run on whichever thread raises the event. The flag is cleared first, so
