@@ -88,8 +88,8 @@ Public Class frmUserPermissions
             Next
             tlFunctions.CollapseAll()
             ' Only the root nodes are expanded, one level each. Deeper levels stay collapsed.
-            Dim numberOfRootNodes As Integer = tlFunctions.Nodes.Count - 1
-            For intCount = 0 To numberOfRootNodes
+            Dim intLastRootIndex As Integer = tlFunctions.Nodes.Count - 1
+            For intCount = 0 To intLastRootIndex
                 tlFunctions.Nodes(intCount).Expand(False)
             Next
             tlFunctions.FocusedNode = tlFunctions.Nodes(0)
