@@ -126,7 +126,7 @@ Public Class frmUserPermissions
 
                     Dim ndeParent As LANTAVIA_DX_TreeListNode
                     Dim intCount As Integer
-                    Dim bln As Boolean
+                    Dim blnSiblingDiffers As Boolean
                     Dim eCheckState As CheckState
 
                     For intCount = 0 To dstResults.Tables(0).Rows.Count - 1
@@ -152,16 +152,16 @@ Public Class frmUserPermissions
                         ' one at a time, so a parent is recomputed after each child, and only the
                         ' last pass counts.
                         If Not ndeNode.ParentNode Is Nothing Then
-                            bln = False
+                            blnSiblingDiffers = False
                             ndeParent = ndeNode.ParentNode
                             For intChildrenCount As Integer = 0 To ndeParent.Nodes.Count - 1
                                 If Not ndeParent.Nodes.Item(intChildrenCount).CheckState = eCheckState Then
                                     SetTickedValue(ndeParent, CheckState.Indeterminate)
-                                    bln = True
+                                    blnSiblingDiffers = True
                                     Exit For
                                 End If
                             Next
-                            If Not bln Then SetTickedValue(ndeParent, eCheckState)
+                            If Not blnSiblingDiffers Then SetTickedValue(ndeParent, eCheckState)
                         End If
 
                         drwFunction = Nothing
@@ -187,7 +187,7 @@ Next_Row:
             If Not ndeNode.ParentNode Is Nothing Then
                 Dim ndeParent As LANTAVIA_DX_TreeListNode = ndeNode.ParentNode
                 Dim eParentState As CheckState
-                Dim bln As Boolean
+                Dim blnSiblingDiffers As Boolean
 
                 ' An Indeterminate child makes every ancestor above it Indeterminate, without
                 ' checking siblings.
@@ -200,12 +200,12 @@ Next_Row:
                         ' becomes Indeterminate.
                         If Not ndeParent.Nodes.Item(intCount).CheckState = eCheckState Then
                             eParentState = CheckState.Indeterminate
-                            bln = True
+                            blnSiblingDiffers = True
                             Exit For
                         End If
                     Next
 
-                    If Not bln Then eParentState = eCheckState
+                    If Not blnSiblingDiffers Then eParentState = eCheckState
                 End If
 
                 SetTickedValue(ndeNode.ParentNode, eParentState)
