@@ -97,15 +97,15 @@ Public Class SecurityClass
 
     Public Sub New(ByRef chlHandler As CentralHandlerLibrary.IHandler)
         Try
-            Dim mcmlPrs As ManageParameters.IManageParameters = New ManageParameters.clsManageParameters
+            Dim prmManageParams As ManageParameters.IManageParameters = New ManageParameters.clsManageParameters
 
             'Set Global Variables
             gchlHandler = chlHandler
-            mcmlPrs.CentralHandler = chlHandler
+            prmManageParams.CentralHandler = chlHandler
             gdbcConnector = gchlHandler.DatabaseObject
             glngLanguage = gchlHandler.Language
             gmlpProcessor = gchlHandler.MultiLingualObject
-            gtypConnection = DBStructure.clsCommonFunctions.InitialiseConnectionVar(gchlHandler, gdbcConnector, gmlpProcessor, mcmlPrs)
+            gtypConnection = DBStructure.clsCommonFunctions.InitialiseConnectionVar(gchlHandler, gdbcConnector, gmlpProcessor, prmManageParams)
 
         Catch ex As Exception
             gchlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
