@@ -11,16 +11,16 @@ Public Class clsPOSGroupScreen
   ''' not thrown.
   ''' </summary>
   Public Shared Function Populate_POSGroupScreen(ByVal dtsDataset As DataSet, ByVal typConnection As IConnectionVars, Optional ByVal iRow As Integer = 0) As cls_POSGroupScreen
-    Dim datIS_DateTimeUTCTr As TrueFalseErrorType
+    Dim typTrueFalseError As TrueFalseErrorType
     Dim typPOSGroupScreen As New cls_POSGroupScreen
 
     Try
-      datIS_DateTimeUTCTr = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
+      typTrueFalseError = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
       ' Only Disaster counts as a failure. A True result means no rows, and the new, blank entity
       ' is returned unchanged.
-      If datIS_DateTimeUTCTr <> TrueFalseErrorType.Error Then
+      If typTrueFalseError <> TrueFalseErrorType.Error Then
 
-        If datIS_DateTimeUTCTr = TrueFalseErrorType.False Then
+        If typTrueFalseError = TrueFalseErrorType.False Then
 
           ' iRow must be below the row count. If it isn't, the exception goes to the handler and
           ' the blank entity is still returned.
@@ -47,16 +47,16 @@ Public Class clsPOSGroupScreen
   End Function
 
   Public Shared Function Populate_POSGroupScreens(ByVal dtsDataset As DataSet, ByVal typConnection As IConnectionVars) As List(Of cls_POSGroupScreen)
-    Dim datIS_DateTimeUTCTr As TrueFalseErrorType
+    Dim typTrueFalseError As TrueFalseErrorType
     Dim lstAudit_Trails As New List(Of cls_POSGroupScreen)
 
     Try
-      datIS_DateTimeUTCTr = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
-      If datIS_DateTimeUTCTr <> TrueFalseErrorType.Error Then
+      typTrueFalseError = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
+      If typTrueFalseError <> TrueFalseErrorType.Error Then
 
         ' An empty dataset gives an empty list, never Nothing. If a row fails partway through, the
         ' rows already added are still returned.
-        If datIS_DateTimeUTCTr = TrueFalseErrorType.False Then
+        If typTrueFalseError = TrueFalseErrorType.False Then
 
           For Each MyRow As DataRow In dtsDataset.Tables(0).Rows
             Dim typPOSGroupScreen As New cls_POSGroupScreen
