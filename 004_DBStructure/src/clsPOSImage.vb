@@ -15,9 +15,9 @@ Public Class clsPOSImage
         Try
             ' DatasetIsEmpty returns TrueVal when the dataset has rows, so TrueVal leads to
             ' reading data. For FalseVal (no rows), the caller gets an empty cls_POSImage.
-            Dim typTrueFalserErr As TrueFalseErrorType = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
-            If typTrueFalserErr <> TrueFalseErrorType.ErrorOccure Then
-                If typTrueFalserErr = TrueFalseErrorType.TrueVal Then
+            Dim typTrueFalseErr As TrueFalseErrorType = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
+            If typTrueFalseErr <> TrueFalseErrorType.ErrorOccure Then
+                If typTrueFalseErr = TrueFalseErrorType.TrueVal Then
                     ' iRow picks which result row to read, and defaults to the first. An iRow past
                     ' the last row throws, which is reported, and the empty object is returned.
                     With dtsDataset.Tables(0).Rows(iRow)
