@@ -304,13 +304,13 @@ Public Class clsProdKitProd
         Populate_ProdKitProds = New List(Of cls_ProdKitProd)
         ' DatasetIsEmpty returns -1 on error and 0 when rows were returned. Any other value means
         ' no rows, which leaves the list empty without reporting an error.
-        Dim lFieldCount As TrueFalseErrorType
+        Dim typTrueFalseError As TrueFalseErrorType
         Try
 
-            lFieldCount = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
+            typTrueFalseError = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
 
-            If lFieldCount <> -1 Then
-                If lFieldCount = 0 Then
+            If typTrueFalseError <> -1 Then
+                If typTrueFalseError = 0 Then
 
                     For Each dtsRow As DataRow In dtsDataset.Tables(0).Rows
                         Dim newProdKitProd As New cls_ProdKitProd
@@ -349,10 +349,10 @@ Public Class clsProdKitProd
             ' when no rows qualify.
             ReDim arrProdKitProd(-1)
 
-            Dim lFieldCount As TrueFalseErrorType = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
+            Dim typTrueFalseError As TrueFalseErrorType = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
 
             'Is the result ok and were rows returned ?
-            If lFieldCount = 0 Then
+            If typTrueFalseError = 0 Then
                 'Populate the array of product constituant objects
                 For lIndex As Integer = 0 To dtsDataset.Tables(0).Rows.Count - 1
                     ' Rows with a KitProductID of 0 are not mapped.
