@@ -478,7 +478,7 @@ Public Class clsProductionPrint
     Public Sub PrintDocument(ByVal typConnection As IConnectionVars, Optional bSendToPrinterOnly As Boolean = False, Optional pstSettings As PrinterSettings = Nothing)
 
         Dim prvPreview As PrintPreview
-        Dim kdLoop As Integer
+        Dim iPage As Integer
 
         ' ReDim _sPages(-1) below makes an empty array of Length 0, so the first ReDim Preserve
         ' _sPages(_sPages.Length) creates a single element at index 0.
@@ -510,16 +510,16 @@ Public Class clsProductionPrint
             clsPrinting.GetPrintingImages(_sPages(_sPages.Length - 1), _hstImages, typConnection)
 
             ' Number the pages
-            For kdLoop = 0 To _sPages.Length - 1
+            For iPage = 0 To _sPages.Length - 1
 
                 ' Add the printing values
-                _stbCurrentPage = New StringBuilder(_sPages(kdLoop))
+                _stbCurrentPage = New StringBuilder(_sPages(iPage))
                 ' Page numbers are only known once every page exists, so they are filled in here.
                 ' They start at 1. For example, with 3 pages the pages read 1, 2 and 3, and
                 ' %NumPages% reads 3 on each.
-                _stbCurrentPage.Replace("%PageNo%", kdLoop + 1)
+                _stbCurrentPage.Replace("%PageNo%", iPage + 1)
                 _stbCurrentPage.Replace("%NumPages%", _sPages.Length)
-                _sPages(kdLoop) = _stbCurrentPage.ToString
+                _sPages(iPage) = _stbCurrentPage.ToString
 
             Next
 
