@@ -578,7 +578,7 @@ Public Class clsPrintPurchaseCreditPickSlip
 			Dim sLineNotesXML As String = ""
 			Dim iLineNotesHeight As Integer
 			Dim iBeginNoteChar As Integer
-			Dim iMaxternNoteChar As Integer
+			Dim iMaxNoteChar As Integer
 			Dim sLineNotesPerLine As String = ""
 			Dim sNotes As String = ""
 			Dim dcNumberLines As Decimal
@@ -735,10 +735,10 @@ Public Class clsPrintPurchaseCreditPickSlip
 							sNotes = Trim(.Item("Notes").ToString)
 
 							iBeginNoteChar = 1
-							iMaxternNoteChar = 85
+							iMaxNoteChar = 85
 
 							If Len(sNotes) > 0 Then
-								dcNumberLines = Len(sNotes) / iMaxternNoteChar
+								dcNumberLines = Len(sNotes) / iMaxNoteChar
 
 								If Fix(dcNumberLines) < dcNumberLines Then
 									dcNumberLines = Fix(dcNumberLines) + 1
@@ -757,8 +757,8 @@ Public Class clsPrintPurchaseCreditPickSlip
 								End If
 
 								Do While Len(sNotes) > 0
-									sLineNotesPerLine = Mid(sNotes, iBeginNoteChar, iMaxternNoteChar)
-									sNotes = Mid(sNotes, iMaxternNoteChar + 1)
+									sLineNotesPerLine = Mid(sNotes, iBeginNoteChar, iMaxNoteChar)
+									sNotes = Mid(sNotes, iMaxNoteChar + 1)
 
 									If sLineNotesPerLine <> "" Then
 										stbPage.Append(sLineNotesXML)
@@ -860,7 +860,7 @@ Public Class clsPrintPurchaseCreditPickSlip
 			Dim stbPage As New StringBuilder
 			Dim iNotesXML As String = ""
 			Dim iNotesHeight As Integer
-			Dim iMaxternNoteChar As Integer
+			Dim iMaxNoteChar As Integer
 			Dim iPosition As Integer
 			Dim iCharsToProcess As Integer
 			Dim iExtraChars As Integer
@@ -868,7 +868,7 @@ Public Class clsPrintPurchaseCreditPickSlip
 			Dim sNotesPerLine As String = ""
 
 
-			iMaxternNoteChar = 85
+			iMaxNoteChar = 85
 			iPosition = _iCurrPageHeight
 			' _iNoteCharStart is 1-based and persists across pages, so only the part of the notes
 			' not yet printed is taken here.
@@ -877,7 +877,7 @@ Public Class clsPrintPurchaseCreditPickSlip
 				Return ""
 			Else
 				iNotesXML = GetReportXML("NOTES_HEADER", iNotesHeight, typConnection)
-				Dim dcNumberLines As Decimal = GetNumberLines(sNotesToProcess, vbNewLine, iMaxternNoteChar, typConnection)
+				Dim dcNumberLines As Decimal = GetNumberLines(sNotesToProcess, vbNewLine, iMaxNoteChar, typConnection)
 				If _bLineContinued = False Then
 
 
@@ -926,7 +926,7 @@ Public Class clsPrintPurchaseCreditPickSlip
 						_bLineContinued = True
 						Exit Do
 					Else
-						iCharsToProcess = GetEndLine(sNotesToProcess, vbNewLine, iMaxternNoteChar, iExtraChars, typConnection)
+						iCharsToProcess = GetEndLine(sNotesToProcess, vbNewLine, iMaxNoteChar, iExtraChars, typConnection)
 						sNotesPerLine = Left(sNotesToProcess, iCharsToProcess)
 						' The start advances past the printed characters plus the extra characters
 						' GetEndLine reports. The remainder is then taken again from the full
