@@ -858,7 +858,7 @@ Public Class clsPrintPurchaseCreditPickSlip
 		GetNotes = ""
 		Try
 			Dim stbPage As New StringBuilder
-			Dim iNotesXML As String = ""
+			Dim sNotesXML As String = ""
 			Dim iNotesHeight As Integer
 			Dim iMaxNoteChar As Integer
 			Dim iPosition As Integer
@@ -876,7 +876,7 @@ Public Class clsPrintPurchaseCreditPickSlip
 			If Len(sNotesToProcess) = 0 Then
 				Return ""
 			Else
-				iNotesXML = GetReportXML("NOTES_HEADER", iNotesHeight, typConnection)
+				sNotesXML = GetReportXML("NOTES_HEADER", iNotesHeight, typConnection)
 				Dim dcNumberLines As Decimal = GetNumberLines(sNotesToProcess, vbNewLine, iMaxNoteChar, typConnection)
 				If _bLineContinued = False Then
 
@@ -891,7 +891,7 @@ Public Class clsPrintPurchaseCreditPickSlip
 							iSectionHeight += iNotesHeight
 							iAvailable -= iNotesHeight
 
-							stbPage.Append(iNotesXML)
+							stbPage.Append(sNotesXML)
 							stbPage.Replace("%LineY1%", iPosition)
 							stbPage.Replace("%NotesTitle%", System.Web.HttpUtility.HtmlEncode("Notes:"))
 
@@ -903,7 +903,7 @@ Public Class clsPrintPurchaseCreditPickSlip
 				Else
 					' On a continued page the title is printed without the blank row and without a
 					' space check.
-					stbPage.Append(iNotesXML)
+					stbPage.Append(sNotesXML)
 					stbPage.Replace("%LineY1%", iPosition)
 					stbPage.Replace("%NotesTitle%", System.Web.HttpUtility.HtmlEncode("Notes (cont...):"))
 
@@ -918,7 +918,7 @@ Public Class clsPrintPurchaseCreditPickSlip
 
 				' Note rows use the NOTES template and its own height, which replaces the title's
 				' height.
-				iNotesXML = GetReportXML("NOTES", iNotesHeight, typConnection)
+				sNotesXML = GetReportXML("NOTES", iNotesHeight, typConnection)
 
 				Do While Len(sNotesToProcess) > 0
 					If iAvailable < iNotesHeight Then
@@ -934,7 +934,7 @@ Public Class clsPrintPurchaseCreditPickSlip
 						_iNoteCharStart = _iNoteCharStart + (iCharsToProcess + iExtraChars)
 						sNotesToProcess = Trim(Mid(_typPurchaseCredit.Notes, _iNoteCharStart))
 						If sNotesPerLine <> "" Then
-							stbPage.Append(iNotesXML)
+							stbPage.Append(sNotesXML)
 							stbPage.Replace("%LineY1%", iPosition)
 							stbPage.Replace("%Notes%", System.Web.HttpUtility.HtmlEncode(sNotesPerLine))
 							iPosition += iNotesHeight
