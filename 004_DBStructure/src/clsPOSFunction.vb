@@ -408,11 +408,11 @@ Public Class clsPOSFunction
             Ds = typConnection.dbcConnector.GetDataSet(sSQL)
 
             Select Case typConnection.dbcConnector.DatasetIsEmpty(Ds)
-                Case -1
+                Case TrueFalseErrorType.Error
                     ' A query error is reported and treated as the name not existing.
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical) : Return False
-                Case 0 : Return True
-                Case 1 : Return False
+                Case TrueFalseErrorType.False : Return True
+                Case TrueFalseErrorType.True : Return False
             End Select
 
         Catch ex As Exception
