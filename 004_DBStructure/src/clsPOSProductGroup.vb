@@ -21,9 +21,9 @@ Public Class clsPOSProductGroup
         Try
 
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
-                Case -1
+                Case TrueFalseErrorType.Error
                     Call typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
-                Case 0
+                Case TrueFalseErrorType.False
                     With dtsDataset.Tables(0).Rows(iRow)
                         typPOSProductGroup.ID = .Item("ID")
 						typPOSProductGroup.POSProductID = .Item("POSProductID")
@@ -53,9 +53,9 @@ Public Class clsPOSProductGroup
         Try
 
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
-                Case -1
+                Case TrueFalseErrorType.Error
                     Call typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
-                Case 0
+                Case TrueFalseErrorType.False
                     For Each dtrDataRow As DataRow In dtsDataset.Tables(0).Rows
                         Dim typitem As New cls_POSProductGroup With {
 							.ID = dtrDataRow.Item("ID")
