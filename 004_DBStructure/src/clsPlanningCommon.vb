@@ -532,11 +532,11 @@ Public Class clsPlanningCommon
             ' Code 0 means rows were returned and -1 a read error. Code 1 falls through to the
             ' default result.
             Select Case typConnection.dbcConnector.DatasetIsEmpty(ods)
-                Case 0
+                Case TrueFalseErrorType.False
                     Return ods.Tables(0).Rows(0).Item(0)
-                Case -1
+                Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, vbCritical)
-                Case 1
+                Case TrueFalseErrorType.True
             End Select
 
         Catch e As Exception
@@ -556,11 +556,11 @@ Public Class clsPlanningCommon
             'Run the query
             Dim ods As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(ods)
-                Case 0
+                Case TrueFalseErrorType.False
                     Return ods.Tables(0).Rows(0).Item(0)
-                Case -1
+                Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, vbCritical)
-                Case 1
+                Case TrueFalseErrorType.True
             End Select
 
         Catch e As Exception
