@@ -220,7 +220,7 @@ Public Class clsProdKitProd
 
             ' -1 means the fetch failed. The result is then replaced by an empty table with the
             ' expected columns, so callers still get Tables(0).
-            If CInt(typConnection.dbcConnector.DatasetIsEmpty(GetProdKitProdSet)) = -1 Then
+            If typConnection.dbcConnector.DatasetIsEmpty(GetProdKitProdSet) = TrueFalseErrorType.Error Then
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, vbCritical)
                 GetProdKitProdSet = InitialiseDataset(typConnection)
             End If
@@ -251,7 +251,7 @@ Public Class clsProdKitProd
 
             l_dtsDataset = typConnection.dbcConnector.GetDataSet(l_strSQL)
 
-            If typConnection.dbcConnector.DatasetIsEmpty(l_dtsDataset) = 0 Then
+            If typConnection.dbcConnector.DatasetIsEmpty(l_dtsDataset) = TrueFalseErrorType.False Then
                 ' SUM returns NULL when no rows match, so this check keeps the result at 0.
                 If Not IsDBNull(l_dtsDataset.Tables(0).Rows(0)(0)) Then
                     GetProdKitProd_TotalComponentQty = CDec(l_dtsDataset.Tables(0).Rows(0)(0))
@@ -309,8 +309,8 @@ Public Class clsProdKitProd
 
             typTrueFalseError = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
 
-            If typTrueFalseError <> -1 Then
-                If typTrueFalseError = 0 Then
+            If typTrueFalseError <> TrueFalseErrorType.Error Then
+                If typTrueFalseError = TrueFalseErrorType.False Then
 
                     For Each dtsRow As DataRow In dtsDataset.Tables(0).Rows
                         Dim newProdKitProd As New cls_ProdKitProd
@@ -352,7 +352,7 @@ Public Class clsProdKitProd
             Dim typTrueFalseError As TrueFalseErrorType = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
 
             'Is the result ok and were rows returned ?
-            If typTrueFalseError = 0 Then
+            If typTrueFalseError = TrueFalseErrorType.False Then
                 'Populate the array of product constituant objects
                 For lIndex As Integer = 0 To dtsDataset.Tables(0).Rows.Count - 1
                     ' Rows with a KitProductID of 0 are not mapped.
@@ -390,8 +390,8 @@ Public Class clsProdKitProd
 
             Dim l_intResult As TrueFalseErrorType = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
 
-            If l_intResult <> -1 Then
-                If l_intResult = 0 Then
+            If l_intResult <> TrueFalseErrorType.Error Then
+                If l_intResult = TrueFalseErrorType.False Then
                     ' lRow must be a valid row index. An index out of range throws here, is
                     ' reported, and the default object is returned.
                     Dim l_dtrRow As DataRow = dtsDataset.Tables(0).Rows(CInt(lRow))
