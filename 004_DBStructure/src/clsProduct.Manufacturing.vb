@@ -180,9 +180,9 @@ Partial Public Class clsProduct
             dsSet = typConnection.dbcConnector.GetDataSet(strSql)
             eTrueFalseErrorType = typConnection.dbcConnector.DatasetIsEmpty(dsSet)
             Select Case eTrueFalseErrorType
-                Case -1
+                Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
-                Case 0
+                Case TrueFalseErrorType.False
                     lCounter = 0
                     For lngItem = 0 To dsSet.Tables(0).Rows.Count - 1
                         lCounter = lCounter + 1
@@ -206,10 +206,10 @@ Partial Public Class clsProduct
             dsSet = typConnection.dbcConnector.GetDataSet(strSql)
             eTrueFalseErrorType = typConnection.dbcConnector.DatasetIsEmpty(dsSet)
             Select Case eTrueFalseErrorType
-                Case -1
+                Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                     typConnection.dbcConnector.ClearErrorException()
-                Case 0
+                Case TrueFalseErrorType.False
                     lItemCounter = 0
                     For lngItem = 0 To dsSet.Tables(0).Rows.Count - 1
                         lItemCounter = lItemCounter + 1
@@ -262,9 +262,9 @@ Partial Public Class clsProduct
             dsSet = typConnection.dbcConnector.GetDataSet(strSql)
             eTrueFalseErrorType = typConnection.dbcConnector.DatasetIsEmpty(dsSet)
             Select Case eTrueFalseErrorType
-                Case -1
+                Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
-                Case 0
+                Case TrueFalseErrorType.False
                     lCounter = dsSet.Tables(0).Rows.Count
                     For lngItem = 0 To dsSet.Tables(0).Rows.Count - 1
                         ' Each pass grows the array by one and writes the slot before the new last
@@ -287,10 +287,10 @@ Partial Public Class clsProduct
             dsSet = typConnection.dbcConnector.GetDataSet(strSql)
             eTrueFalseErrorType = typConnection.dbcConnector.DatasetIsEmpty(dsSet)
             Select Case eTrueFalseErrorType
-                Case -1
+                Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                     typConnection.dbcConnector.ClearErrorException()
-                Case 0
+                Case TrueFalseErrorType.False
                     lItemCounter = dsSet.Tables(0).Rows.Count
                     For lngItem = 0 To dsSet.Tables(0).Rows.Count - 1
                         ReDim Preserve alIncludedAffectedIDs(UBound(alIncludedAffectedIDs) + 1)
@@ -335,15 +335,15 @@ Partial Public Class clsProduct
                 Dim eTrueFalseErrorType As TrueFalseErrorType
                 eTrueFalseErrorType = typConnection.dbcConnector.DatasetIsEmpty(dsSet)
                 Select Case eTrueFalseErrorType
-                    Case -1
+                    Case TrueFalseErrorType.Error
                         typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
-                    Case 0
+                    Case TrueFalseErrorType.False
                         With dsSet.Tables(0).Rows(0)
                             intShelfLifeInterval = .Item("ShelfLifeInterval")
                             intShelfLifeIntervalID = .Item("ShelfLifeIntervalID")
                         End With
                     ' With no product row the interval values stay 0.
-                    Case 1
+                    Case TrueFalseErrorType.True
                 End Select
             End If
             ' An unknown interval leaves the use-by date equal to the manufacturing date.
