@@ -17,7 +17,7 @@ Public Class clsPromotionPrice : Implements AdvancedTextBox.iGetDetails
             ' Comparison binds tighter than Not, so this reads Not (result = -1). Any result
             ' other than the -1 error code enters this branch. An error goes to the Else
             ' branch, which reports the connector's last exception.
-            If Not typConnection.dbcConnector.DatasetIsEmpty(dtsDataset) = -1 Then
+            If Not typConnection.dbcConnector.DatasetIsEmpty(dtsDataset) = TrueFalseErrorType.Error Then
 
 
                 ' An empty dataset leaves the Try, so the blank record below is returned
@@ -552,7 +552,7 @@ Public Class clsPromotionPrice : Implements AdvancedTextBox.iGetDetails
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsPromoPrice)
                 ' A -1 from DatasetIsEmpty is an error. Returning True makes the caller treat
                 ' the failed check as a clash.
-                Case -1
+                Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                     Return True
                 Case TrueFalseErrorType.[True]  'There are no other Promotion Prices for the combination
@@ -622,7 +622,7 @@ Public Class clsPromotionPrice : Implements AdvancedTextBox.iGetDetails
 
             dtsData = chlHandler.DatabaseObject.GetDataSet(sSQL)
             Select Case chlHandler.DatabaseObject.DatasetIsEmpty(dtsData)
-                Case -1
+                Case TrueFalseErrorType.Error
                     chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, chlHandler.DatabaseObject.GetErrorException, MsgBoxStyle.Critical)
                     Return False
                 Case TrueFalseErrorType.[True] 'No data retrieved
