@@ -28,11 +28,11 @@ Public Class clsRouteHeader
             ' A result of 1 has no branch, so an empty dataset returns a new, unfilled
             ' cls_RouteHeader.
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
-                Case -1
+                Case TrueFalseErrorType.Error
                     ' Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
 
-                Case 0
+                Case TrueFalseErrorType.False
                     ' Has rows
                     dtrRow = dtsDataset.Tables(0).Rows(lRow)
                     ' Vital Statistics
@@ -414,13 +414,13 @@ Public Class clsRouteHeader
             dtsMy = typConnection.dbcConnector.GetDataSet(sSQL)
 
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsMy)
-                Case -1
+                Case TrueFalseErrorType.Error
                     ' Error - Shouldn't get this but we'll put it in anyway
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
-                Case 1
+                Case TrueFalseErrorType.True
                     ' Does not exist
                     Return False
-                Case 0
+                Case TrueFalseErrorType.False
                     ' Exists
                     Return True
             End Select
@@ -487,12 +487,12 @@ Public Class clsRouteHeader
             Dim dtsResults As System.Data.DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
 
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsResults)
-                Case -1
+                Case TrueFalseErrorType.Error
                     ' Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
-                Case 1
+                Case TrueFalseErrorType.True
                     ' no rows at all
-                Case 0
+                Case TrueFalseErrorType.False
                     ' one or more rows
 
                     ' can only handle one
@@ -594,14 +594,14 @@ Public Class clsRouteHeader
             Dim dtsMy As System.Data.DataSet = chlHandler.DatabaseObject.GetDataSet(sSQL)
 
             Select Case chlHandler.DatabaseObject.DatasetIsEmpty(dtsMy)
-                Case -1
+                Case TrueFalseErrorType.Error
                     ' Error
                     chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, chlHandler.DatabaseObject.GetErrorException(), MsgBoxStyle.Critical)
                     Return False
-                Case 1
+                Case TrueFalseErrorType.True
                     ' no rows
                     Return False
-                Case 0
+                Case TrueFalseErrorType.False
                     ' one or more rows
 
                     ' Can only handle one
