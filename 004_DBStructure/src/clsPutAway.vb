@@ -1025,11 +1025,11 @@ Public Class clsPutAway
                 Dim bNoLoosePieces As Boolean
                 ' When all stock is packaged, or the packages alone cover the document, every
                 ' loose row is removed. Example: packages of 130 against a document of 120.
-                If CType(decRequiredQty - decPackageQty, Decimal) = 0 Or decPackageQty >= decDocumentTotalQty Then
+                If decRequiredQty - decPackageQty = 0 Or decPackageQty >= decDocumentTotalQty Then
                     bNoLoosePieces = True
 
                 End If
-                Dim decTempQty As Decimal = CType(decRequiredQty - decDocumentTotalQty - decPackageQty, Decimal)
+                Dim decTempQty As Decimal = decRequiredQty - decDocumentTotalQty - decPackageQty
                 ' Only loose rows (PackageID 0) are removed or reduced. Package rows are never
                 ' touched. Loose rows are dropped while they fit within decTempQty, and the first
                 ' one that does not fit is cut by what remains.
@@ -1479,7 +1479,7 @@ Public Class clsPutAway
                             ' capacity fails both tests, so that bin is skipped as well as marked
                             ' full.
                             If decRemainingStockQty <= decCapacityAvailableAsQty - decQtyUsedNow Or decCapacityAvailableAsQty = 0 Then
-                                dtsDataset.Tables(0).Rows(lRowIndex).Item("QtyUsedNow") = CType(decQtyUsedNow + decRemainingStockQty, Decimal)
+                                dtsDataset.Tables(0).Rows(lRowIndex).Item("QtyUsedNow") = decQtyUsedNow + decRemainingStockQty
                                 If decQtyUsedNow + decRemainingStockQty >= decCapacityAvailableAsQty Then
                                     dtsDataset.Tables(0).Rows(lRowIndex).Item("BinIsFull") = 1
                                 End If
@@ -1551,7 +1551,7 @@ Public Class clsPutAway
                                 End If
                                 If decRemainingStockQty <= decCapacityAvailableAsQty - decQtyUsedNow Or decCapacityAvailableAsQty = 0 Then
                                     bFoundBin = True
-                                    dtsDataset.Tables(0).Rows(lRowIndex).Item("QtyUsedNow") = CType(decQtyUsedNow + decRemainingStockQty, Decimal)
+                                    dtsDataset.Tables(0).Rows(lRowIndex).Item("QtyUsedNow") = decQtyUsedNow + decRemainingStockQty
                                     If decQtyUsedNow + decRemainingStockQty >= decCapacityAvailableAsQty Then
                                         dtsDataset.Tables(0).Rows(lRowIndex).Item("BinIsFull") = 1
                                     End If
@@ -1589,7 +1589,7 @@ Public Class clsPutAway
                     drLoose.Item("BinLocationID") = dtsDataset.Tables(0).Rows(lRowIndex).Item("BinLocationID")
                     drLoose.Item("PickedQty") = decRemainingStockQty
                     drLoose.Item("StockQty") = decRemainingStockQty
-                    decStockQty = CType(decStockQty - decRemainingStockQty, Decimal)
+                    decStockQty = decStockQty - decRemainingStockQty
                     dtvBatchBins.Table.Rows.Add(drLoose)
                 Loop
                 dtvBatchBins.Table.AcceptChanges()
