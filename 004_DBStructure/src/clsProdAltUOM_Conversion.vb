@@ -10,7 +10,7 @@ Public Class clsProdAltUOM_Conversion
     '''-------------------------------------------------------------------------------------------------------------
     Public Shared Function Populate_ProdAltUOM_Conversion(lRow As Long, dtsDataset As DataSet, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars) As LANTAVIA.Entities.cls_ProdAltUOM_Conversion
         ' Created up front so the function never returns Nothing, even after an error.
-        Dim eCntrl As New LANTAVIA.Entities.cls_ProdAltUOM_Conversion
+        Dim typProdAltUOM_Conversion As New LANTAVIA.Entities.cls_ProdAltUOM_Conversion
         Dim dtrRow As DataRow
 
         Try
@@ -39,21 +39,21 @@ Public Class clsProdAltUOM_Conversion
                     dtrRow = dtsDataset.Tables(0).Rows(lRow)
 
                     'Populate the cls_ProdAltUOM_Conversion
-                    eCntrl.ProdAltUOMID = dtrRow.Item("ID")
+                    typProdAltUOM_Conversion.ProdAltUOMID = dtrRow.Item("ID")
                     ' Fields are assigned in this order. If one assignment throws, the ones
                     ' already set keep their values and the catch below reports the error.
-                    eCntrl.PrincipalID = dtrRow.Item("PrincipalID")
-                    eCntrl.ProductID = dtrRow.Item("ProductID")
-                    eCntrl.UOMID = dtrRow.Item("UOMID")
-                    eCntrl.ConversionQty = dtrRow.Item("ConversionQty")
-                    eCntrl.SOH_UOMID = dtrRow.Item("SOH_UOMID")
-                    eCntrl.Purchase_UOMID = dtrRow.Item("Purchase_UOMID")
-                    eCntrl.Storage_UOMID = dtrRow.Item("Storage_UOMID")
-                    eCntrl.Sales_UOMID = dtrRow.Item("Sales_UOMID")
-                    eCntrl.SOH_ConversionQty = dtrRow.Item("SOH_ConversionQty")
-                    eCntrl.Purchase_ConversionQty = dtrRow.Item("Purchase_ConversionQty")
-                    eCntrl.Storage_ConversionQty = dtrRow.Item("Storage_ConversionQty")
-                    eCntrl.Sales_ConversionQty = dtrRow.Item("Sales_ConversionQty")
+                    typProdAltUOM_Conversion.PrincipalID = dtrRow.Item("PrincipalID")
+                    typProdAltUOM_Conversion.ProductID = dtrRow.Item("ProductID")
+                    typProdAltUOM_Conversion.UOMID = dtrRow.Item("UOMID")
+                    typProdAltUOM_Conversion.ConversionQty = dtrRow.Item("ConversionQty")
+                    typProdAltUOM_Conversion.SOH_UOMID = dtrRow.Item("SOH_UOMID")
+                    typProdAltUOM_Conversion.Purchase_UOMID = dtrRow.Item("Purchase_UOMID")
+                    typProdAltUOM_Conversion.Storage_UOMID = dtrRow.Item("Storage_UOMID")
+                    typProdAltUOM_Conversion.Sales_UOMID = dtrRow.Item("Sales_UOMID")
+                    typProdAltUOM_Conversion.SOH_ConversionQty = dtrRow.Item("SOH_ConversionQty")
+                    typProdAltUOM_Conversion.Purchase_ConversionQty = dtrRow.Item("Purchase_ConversionQty")
+                    typProdAltUOM_Conversion.Storage_ConversionQty = dtrRow.Item("Storage_ConversionQty")
+                    typProdAltUOM_Conversion.Sales_ConversionQty = dtrRow.Item("Sales_ConversionQty")
 
                     'Clear the Data Row
                     dtrRow = Nothing
@@ -67,7 +67,7 @@ Public Class clsProdAltUOM_Conversion
         '------------------------------------------------------------------------------
         ' Return Result
         '------------------------------------------------------------------------------
-        Return eCntrl
+        Return typProdAltUOM_Conversion
     End Function
 
 
