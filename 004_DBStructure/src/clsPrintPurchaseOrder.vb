@@ -200,11 +200,11 @@ Public Class clsPrintPurchaseOrder
                     Dim iLoop As Integer
 
                     'Repair Order & Backorder Watermarks
-                    Dim lRepairOrderID As Long = clsParamVar.GetID(typConnection, "PURCHASE_ORDER_TYPE", 4, LANTAVIA.Enums.ReturnTypes.NumField1, False)
+                    Dim lRepairOrderID As Long = clsParamVar.GetID(typConnection, "PURCHASE_ORDER_TYPE", ePurchaseOrderType.Works, LANTAVIA.Enums.ReturnTypes.NumField1, False)
                     bIsRepairOrder = False
                     ' The repair type is the PURCHASE_ORDER_TYPE whose NumField1 is 5, the same
                     ' value the constructor maps to a repair order.
-                    If typPurchaseOrder.OrderTypeID = clsParamVar.GetID(typConnection, "PURCHASE_ORDER_TYPE", 5, LANTAVIA.Enums.ReturnTypes.NumField1, False) Then bIsRepairOrder = True
+                    If typPurchaseOrder.OrderTypeID = clsParamVar.GetID(typConnection, "PURCHASE_ORDER_TYPE", ePurchaseOrderType.Repair, LANTAVIA.Enums.ReturnTypes.NumField1, False) Then bIsRepairOrder = True
                     bIsBackOrder = False
                     ' Val makes an empty, zero or non-numeric BackOrderNo count as not a
                     ' backorder.
@@ -349,9 +349,9 @@ Public Class clsPrintPurchaseOrder
                     Dim iLoop As Integer
 
                     'Repair Order & Backorder Watermarks
-                    Dim lRepairOrderID As Long = clsParamVar.GetID(typConnection, "PURCHASE_ORDER_TYPE", 4, LANTAVIA.Enums.ReturnTypes.NumField1, False)
+                    Dim lRepairOrderID As Long = clsParamVar.GetID(typConnection, "PURCHASE_ORDER_TYPE", ePurchaseOrderType.Works, LANTAVIA.Enums.ReturnTypes.NumField1, False)
                     bIsRepairOrder = False
-                    If typPurchaseOrder.OrderTypeID = clsParamVar.GetID(typConnection, "PURCHASE_ORDER_TYPE", 5, LANTAVIA.Enums.ReturnTypes.NumField1, False) Then bIsRepairOrder = True
+                    If typPurchaseOrder.OrderTypeID = clsParamVar.GetID(typConnection, "PURCHASE_ORDER_TYPE", ePurchaseOrderType.Repair, LANTAVIA.Enums.ReturnTypes.NumField1, False) Then bIsRepairOrder = True
                     bIsBackOrder = False
                     If Val(typPurchaseOrder.BackOrderNo) > 0 And sBackOrderWatermark <> "" Then
                         bIsBackOrder = True
@@ -429,7 +429,7 @@ Public Class clsPrintPurchaseOrder
             Dim typPurchaseOrderInstruction As cls_Param = clsParamVar.GetClass(typConnection, "PURCHASE_ORDER_TYPE", LANTAVIA.Enums.ReturnTypes.ID, _typPurchaseOrder.OrderTypeID, False)
             sFormatName = typPurchaseOrderInstruction.TextField3
             If sFormatName = "" Then
-                If _typPurchaseOrder.OrderTypeID = clsParamVar.GetID(typConnection, "PURCHASE_ORDER_TYPE", 3, LANTAVIA.Enums.ReturnTypes.NumField1, False) Then   'Lab Test PO
+                If _typPurchaseOrder.OrderTypeID = clsParamVar.GetID(typConnection, "PURCHASE_ORDER_TYPE", ePurchaseOrderType.LabTest, LANTAVIA.Enums.ReturnTypes.NumField1, False) Then   'Lab Test PO
                     sFormatName = "PURCH_ORD_LAB_TEST_PRINT_FORMAT"
                 Else
                     sFormatName = "PURCHASE_ORDER_PRINT_FORMAT"
@@ -437,15 +437,15 @@ Public Class clsPrintPurchaseOrder
             End If
             ' NumField1 of the order type sets the order kind: 2 sundry, 4 works, 5 repair, 6 or 8
             ' special. These flags must be set before the lines are fetched below.
-            If typPurchaseOrderInstruction.NumField1 = 2 Then
+            If typPurchaseOrderInstruction.NumField1 = ePurchaseOrderType.SundryOrder Then
                 _bIsSundryOrder = True
-            ElseIf typPurchaseOrderInstruction.NumField1 = 4 Then
+            ElseIf typPurchaseOrderInstruction.NumField1 = ePurchaseOrderType.Works Then
                 _bIsWorksOrder = True
-            ElseIf typPurchaseOrderInstruction.NumField1 = 5 Then
+            ElseIf typPurchaseOrderInstruction.NumField1 = ePurchaseOrderType.Repair Then
                 _bIsRepairOrder = True
-            ElseIf typPurchaseOrderInstruction.NumField1 = 6 Then
+            ElseIf typPurchaseOrderInstruction.NumField1 = ePurchaseOrderType.Special Then
                 _bIsSpecialOrder = True
-            ElseIf typPurchaseOrderInstruction.NumField1 = 8 Then
+            ElseIf typPurchaseOrderInstruction.NumField1 = ePurchaseOrderType.IndirectSpecial Then
                 _bIsSpecialOrder = True
             End If
 
