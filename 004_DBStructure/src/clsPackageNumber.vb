@@ -419,7 +419,7 @@ Partial Public Class clsPackageNumber
             Dim sSQL As String = ""
 
             sSQL = "SELECT TOP 1 * FROM WMS_PackageNumber WHERE "
-            sSQL &= " StatusID = " & clsParamVar.GetID(typConnection, "PACKAGE_NUMBER_STATUS", 1, , False)
+            sSQL &= " StatusID = " & clsParamVar.GetID(typConnection, "PACKAGE_NUMBER_STATUS", ePackageNumberStatus.Available, , False)
             sSQL &= " AND PackageID = 0 "
             If lPackageTypeID > 0 Then
                 sSQL &= " AND PackageTypeID = " & lPackageTypeID
@@ -462,8 +462,8 @@ Partial Public Class clsPackageNumber
 
         Try
             Dim sSQL As String = ""
-            Dim lAvailableID As Long = clsParamVar.GetID(typConnection, "PACKAGE_NUMBER_STATUS", 1, , False)
-            Dim lUsedID As Long = clsParamVar.GetID(typConnection, "PACKAGE_NUMBER_STATUS", 2, , False)
+            Dim lAvailableID As Long = clsParamVar.GetID(typConnection, "PACKAGE_NUMBER_STATUS", ePackageNumberStatus.Available, , False)
+            Dim lUsedID As Long = clsParamVar.GetID(typConnection, "PACKAGE_NUMBER_STATUS", ePackageNumberStatus.Used, , False)
             Dim dts As DataSet
             Dim lPalletNumberID As Long = 0
 
