@@ -407,7 +407,7 @@ Public Class clsPickFaceReplenishment
         Try
             'Update the replenishment to completed
             If blnResult Then
-                typStockMovement.StatusID = clsParamVar.GetID(typConnection, "STOCK_MOVEMENT_STATUS", 2, ReturnTypes.NumField1, False)
+                typStockMovement.StatusID = clsParamVar.GetID(typConnection, "STOCK_MOVEMENT_STATUS", eStockMovementStatus.Despatched, ReturnTypes.NumField1, False)
                 blnResult = clsStockMovement.UpdateStockMovement(typStockMovement, True, True, typConnection, False, True)
             End If
 
@@ -439,7 +439,7 @@ Public Class clsPickFaceReplenishment
         typStockMovement.Reference = ""
         typStockMovement.Notes = sDescription
         typStockMovement.UserID = typConnection.chlHandler.UserID
-        typStockMovement.StatusID = clsParamVar.GetID(typConnection, "STOCK_MOVEMENT_STATUS", 0, ReturnTypes.NumField1, False)
+        typStockMovement.StatusID = clsParamVar.GetID(typConnection, "STOCK_MOVEMENT_STATUS", eStockMovementStatus.Entered, ReturnTypes.NumField1, False)
         typStockMovement.LastUpdated = Date.Now
         typStockMovement.AllowMoveFromPackagesFlag = YesNoType.Yes
         If iPriorityOption > 0 Then
