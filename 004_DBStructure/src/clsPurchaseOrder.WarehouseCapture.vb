@@ -326,7 +326,7 @@ Partial Public Class clsPurchaseOrder
             sSQL &= "INNER JOIN PurchaseOrder ON PurchaseOrder.ID = PurchaseOrderLine.PurchaseOrderID "
             sSQL &= "WHERE PurchaseOrderLine.ID = " & lOrigPurchaseOrderLineID _
                 & " OR PurchaseOrderLine.OrigPurchaseOrderLineID = " & lOrigPurchaseOrderLineID
-            sSQL &= " AND PurchaseOrder.StatusID = " & clsParamVar.GetID(typConnection, "PURCHASE_ORDER_STATUS", 2, ReturnTypes.NumField1, False)
+            sSQL &= " AND PurchaseOrder.StatusID = " & clsParamVar.GetID(typConnection, "PURCHASE_ORDER_STATUS", ePurchaseOrderStatus.Receipted, ReturnTypes.NumField1, False)
             sSQL &= " AND PurchaseOrder.ID <> " & lExceptID
             DS = typConnection.dbcConnector.GetDataSet(sSQL)
 
@@ -430,7 +430,7 @@ Partial Public Class clsPurchaseOrder
             sSQL &= " INNER JOIN ProdAltUOM ON ProdAltUOM.ID = PurchaseOrderLine.ProductUOMID "
 
             sSQL &= " WHERE PurchaseOrder.OrderNo = " & typConnection.dbcConnector.Str2SQL(sOrderNo)
-            sSQL &= " AND PurchaseOrder.StatusID = " & clsParamVar.GetID(typConnection, "PURCHASE_ORDER_STATUS", 2, ReturnTypes.NumField1, False)
+            sSQL &= " AND PurchaseOrder.StatusID = " & clsParamVar.GetID(typConnection, "PURCHASE_ORDER_STATUS", ePurchaseOrderStatus.Receipted, ReturnTypes.NumField1, False)
             sSQL &= " AND PurchaseOrder.ID < " & lCurrrentOrderID
             ' Lines with zero received are skipped, while negative quantities are still summed.
             sSQL &= " AND QtyReceived <> 0 "
