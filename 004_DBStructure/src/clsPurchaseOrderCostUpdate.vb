@@ -82,7 +82,7 @@ Public Class clsPurchaseOrderCostUpdate
             End If
 
             'As it is being updated based on the status value,it needs to be saved before this code
-            If UpdatePurchaseOrderCostUpdate And typPurchaseOrderCostUpdate.StatusID = clsParamVar.GetID(typConnection, "PURCHASE_COST_UPDATE_STATUS", 2, ReturnTypes.NumField1, False) Then
+            If UpdatePurchaseOrderCostUpdate And typPurchaseOrderCostUpdate.StatusID = clsParamVar.GetID(typConnection, "PURCHASE_COST_UPDATE_STATUS", ePurchaseOrderCostUpdateStatus.Updated, ReturnTypes.NumField1, False) Then
                 UpdatePurchaseOrderCostUpdate = UpdatePurchaseOrderCosts(typPurchaseOrderCostUpdate, typConnection, bFromGSTFix)
             End If
 
@@ -134,7 +134,7 @@ Public Class clsPurchaseOrderCostUpdate
             If InsertPurchaseOrderCostUpdate Then InsertPurchaseOrderCostUpdate = clsPurchaseOrderCostUpdateLineExtraCharge.SavePurchaseOrderCostUpdateLineExtraCharges(typPurchaseOrderCostUpdate, typConnection)
 
             'As it is being updated based on the status value,it needs to be saved before this code
-            If InsertPurchaseOrderCostUpdate And typPurchaseOrderCostUpdate.StatusID = clsParamVar.GetID(typConnection, "PURCHASE_COST_UPDATE_STATUS", 2, ReturnTypes.NumField1, False) Then
+            If InsertPurchaseOrderCostUpdate And typPurchaseOrderCostUpdate.StatusID = clsParamVar.GetID(typConnection, "PURCHASE_COST_UPDATE_STATUS", ePurchaseOrderCostUpdateStatus.Updated, ReturnTypes.NumField1, False) Then
                 InsertPurchaseOrderCostUpdate = UpdatePurchaseOrderCosts(typPurchaseOrderCostUpdate, typConnection, False)
             End If
             'Retrieve the update number and update the object
@@ -482,7 +482,7 @@ Public Class clsPurchaseOrderCostUpdate
                     'Update costs of all other purchases orders where the costs are updated,and
                     'effective date after the receipt date of this order
                     sSQL = "SELECT DISTINCT ReferenceID FROM ProductCost WHERE EffectiveDate > " & typConnection.dbcConnector.Date2SQL(typPurchaseOrder.ReceiptDate) & " AND ProvisionalFlag = 0 "
-                    sSQL &= " AND ReferenceTypeID = " & CStr(clsParamVar.GetID(typConnection, "PRODUCT_COST_TYPE", 1, ReturnTypes.NumField1, False))
+                    sSQL &= " AND ReferenceTypeID = " & CStr(clsParamVar.GetID(typConnection, "PRODUCT_COST_TYPE", eProductCostType.PurchaseOrder, ReturnTypes.NumField1, False))
                     ' The key list cannot be empty here, because reaching this point needs a
                     ' recalculated product, so the IN list is never empty.
                     sSQL &= " AND ProductID In (" & String.Join(",", decCostGoodsDict.Keys) & ") "
@@ -534,7 +534,7 @@ Public Class clsPurchaseOrderCostUpdate
             sSQL = "SELECT TOP 1 PurchaseOrder.ID FROM PurchaseOrderLine INNER JOIN PurchaseOrder ON PurchaseOrder.ID = PurchaseOrderLine.PurchaseOrderID "
             sSQL &= " WHERE PurchaseOrderLine.ProductID = " & CStr(lProductID)
             sSQL &= " AND PurchaseOrder.CostsNotUpdated = " & CStr(YesNoType.Yes)
-            sSQL &= " AND PurchaseOrder.StatusID = " & CStr(clsParamVar.GetID(typConnection, "PURCHASE_ORDER_STATUS", 2, ReturnTypes.NumField1, False))
+            sSQL &= " AND PurchaseOrder.StatusID = " & CStr(clsParamVar.GetID(typConnection, "PURCHASE_ORDER_STATUS", ePurchaseOrderStatus.Receipted, ReturnTypes.NumField1, False))
             sSQL &= " AND PurchaseOrder.ReceiptDate <= " & typConnection.dbcConnector.Date2SQL(dteReceiptDate)
             Dim dtsEarlier As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
 
@@ -570,20 +570,20 @@ Public Class clsPurchaseOrderCostUpdate
             typPurchaseOrderCostUpdate = GetPurchaseOrderCostUpdate(lPurchaseOrderCostUpdateID, typConnection)
             ' Only an update in status 1 can be cancelled; any other status is refused with a
             ' message showing its number.
-            If typPurchaseOrderCostUpdate.StatusID <> clsParamVar.GetID(typConnection, "PURCHASE_COST_UPDATE_STATUS", 1, ReturnTypes.NumField1, False) Then
+            If typPurchaseOrderCostUpdate.StatusID <> clsParamVar.GetID(typConnection, "PURCHASE_COST_UPDATE_STATUS", ePurchaseOrderCostUpdateStatus.Entered, ReturnTypes.NumField1, False) Then
                 typConnection.chlHandler.MLMsg_Handler(cModuleName & "_1", MsgBoxStyle.Exclamation, typPurchaseOrderCostUpdate.UpdateNo)
                 Return False
             End If
 
             ' Any result other than False, including an error, is treated as locked.
-            If clsRecordLock.CheckLock(clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", 246, ReturnTypes.NumField1, False), lPurchaseOrderCostUpdateID, False, typConnection, sMessage) <> TrueFalseErrorType.False Then
+            If clsRecordLock.CheckLock(clsParamVar.GetID(typConnection, "RECORD_LOCK_TYPE", eRecordLockType.PurchaseOrderCostUpdate, ReturnTypes.NumField1, False), lPurchaseOrderCostUpdateID, False, typConnection, sMessage) <> TrueFalseErrorType.False Then
                 typConnection.chlHandler.MLMsg_Handler("stdRecordLocked", MsgBoxStyle.Exclamation, sMessage)
                 Return False
             End If
 
             ' With status 3 the save below does not rerun the costing, which runs only for status
             ' 2.
-            typPurchaseOrderCostUpdate.StatusID = clsParamVar.GetID(typConnection, "PURCHASE_COST_UPDATE_STATUS", 3, ReturnTypes.NumField1, False)
+            typPurchaseOrderCostUpdate.StatusID = clsParamVar.GetID(typConnection, "PURCHASE_COST_UPDATE_STATUS", ePurchaseOrderCostUpdateStatus.Cancelled, ReturnTypes.NumField1, False)
             Return UpdatePurchaseOrderCostUpdate(typPurchaseOrderCostUpdate, typConnection, False)
 
         Catch ex As Exception
