@@ -155,7 +155,7 @@ Public Class clsPurchaseOrderCostUpdateExtraCharges
             ' Charges whose cost update has the status returned by clsParamVar.GetID for
             ' PURCHASE_COST_UPDATE_STATUS, 3 are not counted. lExceptID leaves out the cost
             ' update being edited, so its own charges never match.
-            sSQL &= " AND PurchaseOrderCostUpdate.StatusID <> " & clsParamVar.GetID(typConnection, "PURCHASE_COST_UPDATE_STATUS", 3, ReturnTypes.NumField1, False)
+            sSQL &= " AND PurchaseOrderCostUpdate.StatusID <> " & clsParamVar.GetID(typConnection, "PURCHASE_COST_UPDATE_STATUS", ePurchaseOrderCostUpdateStatus.Cancelled, ReturnTypes.NumField1, False)
             Dim ds As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
             ' Only the DatasetIsEmpty result gives False. Both a query error and an exception
             ' give True, so a failed check reads the same as an invoice in use.
@@ -186,7 +186,7 @@ Public Class clsPurchaseOrderCostUpdateExtraCharges
             sSQL &= " WHERE PurchaseOrderCostUpdateExtraCharges.CreditorInvoiceID IN (" & String.Join(",", lstCreditorInvoiceID) & ") "
             sSQL &= " AND PurchaseOrderCostUpdateExtraCharges.PurchaseOrderCostUpdateID <> " & lExceptID
             ' The same status and lExceptID filters as IsInvoiceInCostUpdate apply here.
-            sSQL &= " AND PurchaseOrderCostUpdate.StatusID <> " & clsParamVar.GetID(typConnection, "PURCHASE_COST_UPDATE_STATUS", 3, ReturnTypes.NumField1, False)
+            sSQL &= " AND PurchaseOrderCostUpdate.StatusID <> " & clsParamVar.GetID(typConnection, "PURCHASE_COST_UPDATE_STATUS", ePurchaseOrderCostUpdateStatus.Cancelled, ReturnTypes.NumField1, False)
             Dim ds As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
             ' True comes only from the DatasetIsEmpty case and from an exception. A query
             ' error returns False after it is reported.
