@@ -110,7 +110,7 @@ Public Class clsPurchaseOrderCostUpdateLineExtraCharge
             sSQL &= " AND PurchaseOrderCostUpdateLineExtraCharge.PurchaseOrderCostUpdateID <> " & lExceptID
             ' Cost updates whose StatusID equals the ID that clsParamVar.GetID resolves for
             ' PURCHASE_COST_UPDATE_STATUS with 3 are ignored.
-            sSQL &= " AND PurchaseOrderCostUpdate.StatusID <> " & clsParamVar.GetID(typConnection, "PURCHASE_COST_UPDATE_STATUS", 3, ReturnTypes.NumField1, False)
+            sSQL &= " AND PurchaseOrderCostUpdate.StatusID <> " & clsParamVar.GetID(typConnection, "PURCHASE_COST_UPDATE_STATUS", ePurchaseOrderCostUpdateStatus.Cancelled, ReturnTypes.NumField1, False)
             Dim dstResults As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
             ' DatasetIsEmpty returning False means a row was found.
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dstResults)
@@ -144,7 +144,7 @@ Public Class clsPurchaseOrderCostUpdateLineExtraCharge
             sSQL &= " INNER JOIN PurchaseOrderCostUpdate ON PurchaseOrderCostUpdate.ID = PurchaseOrderCostUpdateLineExtraCharge.PurchaseOrderCostUpdateID"
             sSQL &= " WHERE PurchaseOrderCostUpdateLineExtraCharge.PurchaseOrderID IN (" & String.Join(",", lstPurchaseOrders) & ") "
             sSQL &= " AND PurchaseOrderCostUpdateLineExtraCharge.PurchaseOrderCostUpdateID <> " & lExceptID
-            sSQL &= " AND PurchaseOrderCostUpdate.StatusID <> " & clsParamVar.GetID(typConnection, "PURCHASE_COST_UPDATE_STATUS", 3, ReturnTypes.NumField1, False)
+            sSQL &= " AND PurchaseOrderCostUpdate.StatusID <> " & clsParamVar.GetID(typConnection, "PURCHASE_COST_UPDATE_STATUS", ePurchaseOrderCostUpdateStatus.Cancelled, ReturnTypes.NumField1, False)
             Dim dstResults As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dstResults)
                 Case TrueFalseErrorType.[False]
