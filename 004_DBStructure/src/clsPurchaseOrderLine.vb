@@ -223,7 +223,7 @@ Public Class clsPurchaseOrderLine
         typProductCost.CostPrice = decCost
         typProductCost.EffectiveDate = dteEffective.Date
         typProductCost.ProvisionalFlag = If(bProvisional, YesNoType.Yes, YesNoType.No)
-        typProductCost.ReferenceTypeID = clsParamVar.GetID(typConnection, "PRODUCT_COST_TYPE", 1)
+        typProductCost.ReferenceTypeID = clsParamVar.GetID(typConnection, "PRODUCT_COST_TYPE", eProductCostType.PurchaseOrder)
         typProductCost.ReferenceID = typPurchaseOrder.ID
         typProductCost.UserID = typConnection.chlHandler.UserID
         If Not typConnection.dbcConnector.ExecTransaction(clsProductCost.GetSQL_SaveProductCost(typProductCost, typConnection.chlHandler, typConnection.prmParameters)) Then Return False
