@@ -246,28 +246,28 @@ Public Class clsRoutingOperation
             ' free-text comment. Any other type ID has no ELSE branch, so ReferenceCode,
             ' ReferenceDesc and DisplayBlockText come back NULL.
             sSQL &= ", CASE [MFG_RoutingOperation].[OperationTypeID] " & vbNewLine
-            sSQL &= "   WHEN " & clsParamVar.GetID(typConnection, "ROUTING_OPERATION_TYPE", 1, ReturnTypes.NumField1, False) & " THEN " & vbNewLine
+            sSQL &= "   WHEN " & clsParamVar.GetID(typConnection, "ROUTING_OPERATION_TYPE", eRoutingOperationType.Product, ReturnTypes.NumField1, False) & " THEN " & vbNewLine
             sSQL &= clsCommonFunctions.GetSQL_MLField(typConnection.chlHandler, "Code", "Product", "Product_ML", "")
-            sSQL &= "   WHEN " & clsParamVar.GetID(typConnection, "ROUTING_OPERATION_TYPE", 2, ReturnTypes.NumField1, False) & " THEN " & vbNewLine
+            sSQL &= "   WHEN " & clsParamVar.GetID(typConnection, "ROUTING_OPERATION_TYPE", eRoutingOperationType.STDComment, ReturnTypes.NumField1, False) & " THEN " & vbNewLine
             sSQL &= "       [MFG_StdComment].[Code] " & vbNewLine
-            sSQL &= "   WHEN " & clsParamVar.GetID(typConnection, "ROUTING_OPERATION_TYPE", 3, ReturnTypes.NumField1, False) & " THEN " & vbNewLine
+            sSQL &= "   WHEN " & clsParamVar.GetID(typConnection, "ROUTING_OPERATION_TYPE", eRoutingOperationType.FreeComment, ReturnTypes.NumField1, False) & " THEN " & vbNewLine
             sSQL &= "       '' " & vbNewLine                                                                'Non standard comment
             sSQL &= "  END AS ReferenceCode " & vbNewLine
             sSQL &= ", CASE [MFG_RoutingOperation].[OperationTypeID] " & vbNewLine
-            sSQL &= "   WHEN " & clsParamVar.GetID(typConnection, "ROUTING_OPERATION_TYPE", 1, ReturnTypes.NumField1, False) & " THEN " & vbNewLine
+            sSQL &= "   WHEN " & clsParamVar.GetID(typConnection, "ROUTING_OPERATION_TYPE", eRoutingOperationType.Product, ReturnTypes.NumField1, False) & " THEN " & vbNewLine
             sSQL &= clsCommonFunctions.GetSQL_MLField(typConnection.chlHandler, "LongDescription", "Product", "Product_ML", "")
-            sSQL &= "   WHEN " & clsParamVar.GetID(typConnection, "ROUTING_OPERATION_TYPE", 2, ReturnTypes.NumField1, False) & " THEN " & vbNewLine
+            sSQL &= "   WHEN " & clsParamVar.GetID(typConnection, "ROUTING_OPERATION_TYPE", eRoutingOperationType.STDComment, ReturnTypes.NumField1, False) & " THEN " & vbNewLine
             sSQL &= "       [MFG_StdComment].[Description] " & vbNewLine
-            sSQL &= "   WHEN " & clsParamVar.GetID(typConnection, "ROUTING_OPERATION_TYPE", 3, ReturnTypes.NumField1, False) & " THEN " & vbNewLine
+            sSQL &= "   WHEN " & clsParamVar.GetID(typConnection, "ROUTING_OPERATION_TYPE", eRoutingOperationType.FreeComment, ReturnTypes.NumField1, False) & " THEN " & vbNewLine
             sSQL &= "       [MFG_RoutingOperation].[OperationDesc] " & vbNewLine                            'Non standard comment
             sSQL &= "  END AS ReferenceDesc "
             'Blocktext
             sSQL &= ", CASE [MFG_RoutingOperation].[OperationTypeID] " & vbNewLine
-            sSQL &= "   WHEN " & clsParamVar.GetID(typConnection, "ROUTING_OPERATION_TYPE", 1, ReturnTypes.NumField1, False) & " THEN " & vbNewLine
+            sSQL &= "   WHEN " & clsParamVar.GetID(typConnection, "ROUTING_OPERATION_TYPE", eRoutingOperationType.Product, ReturnTypes.NumField1, False) & " THEN " & vbNewLine
             sSQL &= "     '' "
-            sSQL &= "   WHEN " & clsParamVar.GetID(typConnection, "ROUTING_OPERATION_TYPE", 2, ReturnTypes.NumField1, False) & " THEN " & vbNewLine
+            sSQL &= "   WHEN " & clsParamVar.GetID(typConnection, "ROUTING_OPERATION_TYPE", eRoutingOperationType.STDComment, ReturnTypes.NumField1, False) & " THEN " & vbNewLine
             sSQL &= "       [MFG_StdComment].[BlockText] " & vbNewLine
-            sSQL &= "   WHEN " & clsParamVar.GetID(typConnection, "ROUTING_OPERATION_TYPE", 3, ReturnTypes.NumField1, False) & " THEN " & vbNewLine
+            sSQL &= "   WHEN " & clsParamVar.GetID(typConnection, "ROUTING_OPERATION_TYPE", eRoutingOperationType.FreeComment, ReturnTypes.NumField1, False) & " THEN " & vbNewLine
             sSQL &= "       [MFG_RoutingOperation].[BlockText] " & vbNewLine                                'Non standard comment
             ' For type 2, the text comes from MFG_StdComment rather than from the line's own
             ' BlockText column.
