@@ -203,7 +203,7 @@ Public Class clsPOD
                 If clsCommonFunctions.CompleteTransaction(typConnection, sSQL) Then
                     ' The event is raised only after the batch has committed, so a failure here
                     ' does not undo the consignment update.
-                    If typPOD.PODImageFilename <> "" And typPOD.PrevPhysicalStatusID <> clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", 6, LANTAVIA.Enums.ReturnTypes.NumField1, False) Then  'a POD image is present and the consignment was not already PODed, so create the POD event
+                    If typPOD.PODImageFilename <> "" And typPOD.PrevPhysicalStatusID <> clsParamVar.GetID(typConnection, "CONSIGN_OPER_STATUS", eConsignOperStatus.POD, LANTAVIA.Enums.ReturnTypes.NumField1, False) Then  'a POD image is present and the consignment was not already PODed, so create the POD event
                         clsEvent.CreateConsignmentEvent(eEventType.Tbl_Event_ConsignmentPODed, typPOD.ConsignmentID, 0, 0, Guid.NewGuid, typConnection, False, 0, 0)
                     End If
                     Return True
