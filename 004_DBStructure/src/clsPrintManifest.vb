@@ -2237,7 +2237,7 @@ DoneTimes:
             chkTempl = Nothing
             ' This reference type must match the one used to select documents in
             ' PrintDocumentStorageDocuments.
-            lTypeID = clsParamVar.GetID(typConnection, "DOC_STORAGE_REF_TYPE", 18, ReturnTypes.NumField1, False)
+            lTypeID = clsParamVar.GetID(typConnection, "DOC_STORAGE_REF_TYPE", eDocumentStorageReferenceType.Customer_Order, ReturnTypes.NumField1, False)
             dvCategories = clsParamVar.GetParamDataView(typConnection, "DOCUMENT_STORAGE_CATEGORY", True, True)
             '' NumField1 in this parameter ID denotes the Reference Type
 
@@ -2378,7 +2378,7 @@ DoneTimes:
             Dim sFilename As String = ""
             Dim pstSettings As New Drawing.Printing.PrinterSettings
             Dim typFileContent As cls_FileStructure
-            Dim lConsignmentOrderTypeID As Int64 = clsParamVar.GetID(typConnection, "DOC_STORAGE_REF_TYPE", 18, ReturnTypes.NumField1, False)
+            Dim lConsignmentOrderTypeID As Int64 = clsParamVar.GetID(typConnection, "DOC_STORAGE_REF_TYPE", eDocumentStorageReferenceType.Customer_Order, ReturnTypes.NumField1, False)
 
             sSQL &= " SELECT * FROM ( " & vbCrLf
             sSQL &= " SELECT "
@@ -2396,7 +2396,7 @@ DoneTimes:
             '' This will cause other lines to be ignored
             sSQL &= " INNER JOIN CustomerOrder ON CustomerOrder.ConsignmentID = TMS_ManifestLine.ConsignmentID " & vbCrLf
             sSQL &= " INNER JOIN DocumentStorage DOC ON DOC.ReferenceID = CustomerOrder.ID AND DOC.ReferenceTypeID = " & lConsignmentOrderTypeID & vbCrLf
-            sSQL &= " WHERE CustomerOrder.OperationalStatusID <> " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", 8, ReturnTypes.NumField1, False) & vbCrLf
+            sSQL &= " WHERE CustomerOrder.OperationalStatusID <> " & clsParamVar.GetID(typConnection, "CUSTOMER_ORDER_PHYSICAL_STATUS", eCustOrdPhysicalStatus.Cancelled, ReturnTypes.NumField1, False) & vbCrLf
             sSQL &= " AND TMS_ManifestLine.ManifestID = " & lManifestID & vbCrLf
             sSQL &= " AND DOC.CategoryID IN (" & String.Join(",", dicCategoryPrinters.Keys) & ") "
             If lConsignmentID > 0 Then
