@@ -116,11 +116,11 @@ Public Class clsPrintPurchaseCreditPickSlip
 
 			Dim hstImages As New Hashtable
 			Dim objPS As New Drawing.Printing.PrinterSettings
-			Dim objpv1 As New Print_Preview.PrintPreview(False)
+			Dim objPreview As New Print_Preview.PrintPreview(False)
 
 			Dim typDef As New clsDefaultValueVar(typConnection, "PRINTING")
 
-			If objpv1.ShowPrintDialog(objPS) = Windows.Forms.DialogResult.OK Then
+			If objPreview.ShowPrintDialog(objPS) = Windows.Forms.DialogResult.OK Then
 
 				Dim iMaxPages As Integer = Val(typDef.GetValue("MaxPagePerPrintJob", EnumReturnValue.VALUE_OBJECT))
 				If iMaxPages = 0 Then iMaxPages = 10 ' Default to 10 pages if value is 0
@@ -149,7 +149,7 @@ Public Class clsPrintPurchaseCreditPickSlip
 					' credit is added, so a job can exceed iMaxPages. Example: with a limit of 10,
 					' 8 pages held and a 4-page credit, 12 pages are sent.
 					If aryTotalLines.Length >= iMaxPages Then
-						objpv1.PrintToPrinter(aryTotalLines, Nothing, objPS, hstImages)
+						objPreview.PrintToPrinter(aryTotalLines, Nothing, objPS, hstImages)
 						ReDim aryTotalLines(-1)
 					End If
 					prgProgress.Increment(1)
@@ -160,7 +160,7 @@ Public Class clsPrintPurchaseCreditPickSlip
 				Next
 				prgProgress.Value = prgProgress.Maximum
 				' Sends the pages still held below the limit after the last credit.
-				If aryTotalLines.Length > 0 Then objpv1.PrintToPrinter(aryTotalLines, typConnection.chlHandler.ApplicationObject, objPS, hstImages)
+				If aryTotalLines.Length > 0 Then objPreview.PrintToPrinter(aryTotalLines, typConnection.chlHandler.ApplicationObject, objPS, hstImages)
 			End If
 
 		Catch ex As Exception
@@ -249,7 +249,7 @@ Public Class clsPrintPurchaseCreditPickSlip
 			Dim iPageFoot As Integer
 			Dim sHead As String = ""
 			Dim iCount As Integer
-			Dim objpv1 As Print_Preview.PrintPreview
+			Dim objPreview As Print_Preview.PrintPreview
 
 			_iNoteCharStart = 1
 
@@ -324,10 +324,10 @@ Public Class clsPrintPurchaseCreditPickSlip
 				_sPages(iCount) = _stbCurrentPage.ToString
 			Next
 			clsPrinting.GetPrintingImages(_sPages(0), _hstImages, typConnection)
-			objpv1 = New Print_Preview.PrintPreview(False)
-			If typConnection.chlHandler.SecurityObject.IsSuperUser = True Then objpv1.EditingMode = True
+			objPreview = New Print_Preview.PrintPreview(False)
+			If typConnection.chlHandler.SecurityObject.IsSuperUser = True Then objPreview.EditingMode = True
 			If bPreview = True Then
-				objpv1.PrintPreview(_sPages, typConnection.chlHandler.ApplicationObject, _hstImages, Nothing)
+				objPreview.PrintPreview(_sPages, typConnection.chlHandler.ApplicationObject, _hstImages, Nothing)
 			End If
 			Dim sTextField As String = ""
 
