@@ -1879,16 +1879,16 @@ WriteFileComplete:
                                                   enumExportType As LANTAVIA.Enums.EnumEmailAndExportType,
                                                   bUseSFTP As Boolean) As Boolean
         Dim bRet As Boolean
-        Dim dSingleNotificationDeliveryResult As Boolean
+        Dim bSingleNotificationDeliveryResult As Boolean
         ' One upload per image source field. Non-image data types give a single Nothing entry, so
         ' there is one upload with no name suffix.
         Dim lstFilesList As List(Of String) = GetImageSourceFieldList(CType(clsParamVar.GetEnum(typConnection, "NOTIFICATION_DATATYPE", typEvent.DataTypeID), eNotificationDataType), typEvent, lstFields, lstAvailableFields, lstData, typConnection)
         bRet = True
         For Each sImageSourceField As String In lstFilesList
-            dSingleNotificationDeliveryResult = ExportNotification_FTP_Single(typEvent, lstFields, lstAvailableFields, lstData, typConnection, typNotification, lstErrors, enumExportType, bUseSFTP, sImageSourceField)
+            bSingleNotificationDeliveryResult = ExportNotification_FTP_Single(typEvent, lstFields, lstAvailableFields, lstData, typConnection, typNotification, lstErrors, enumExportType, bUseSFTP, sImageSourceField)
             ' Each field is uploaded even after an earlier failure. The result is True only if
             ' every upload succeeded.
-            bRet = bRet And dSingleNotificationDeliveryResult
+            bRet = bRet And bSingleNotificationDeliveryResult
         Next
         Return bRet
     End Function
