@@ -2402,11 +2402,11 @@ WriteFileComplete:
                                     Dim iStatus As Integer = CType(response.StatusCode, Integer)
 
                                     ' Transient status codes for retry (429, 502, 503, 504)
-                                    Dim iTransient As Boolean = (iStatus = 429 OrElse iStatus = 502 OrElse iStatus = 503 OrElse iStatus = 504)
+                                    Dim bTransient As Boolean = (iStatus = 429 OrElse iStatus = 502 OrElse iStatus = 503 OrElse iStatus = 504)
 
                                     ' Only 429, 502, 503 and 504 are retried. Any other
                                     ' non-success status is logged once and ends the loop.
-                                    If iTransient Then
+                                    If bTransient Then
                                         Dim dDelay As TimeSpan? = Nothing
 
                                         If response.Headers.RetryAfter IsNot Nothing Then
