@@ -31,13 +31,13 @@ Partial Public Class clsNewPricingCodeVariables
     ''' </summary>
     Private Function Populate_PricingHeader(ByVal dtsDataset As DataSet, Optional ByVal lRow As Long = 0) As cls_PricingHeader
         Dim typRetPricingHeader As New cls_PricingHeader
-        Dim lngResRows As TrueFalseErrorType
+        Dim typTrueFalseError As TrueFalseErrorType
         Try
             ' Check if SP return 0 values
-            lngResRows = _typConnection.chlHandler.DatabaseObject.DatasetIsEmpty(dtsDataset)
-            If lngResRows = TrueFalseErrorType.Err Then
+            typTrueFalseError = _typConnection.chlHandler.DatabaseObject.DatasetIsEmpty(dtsDataset)
+            If typTrueFalseError = TrueFalseErrorType.Err Then
                 _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, _typConnection.chlHandler.DatabaseObject.GetErrorException(), MsgBoxStyle.Critical)
-            ElseIf lngResRows = TrueFalseErrorType.False Then
+            ElseIf typTrueFalseError = TrueFalseErrorType.False Then
                 ' lRow must be a valid row index; an out-of-range index throws and is handled like
                 ' any other error.
                 With dtsDataset.Tables(0).Rows(lRow)
