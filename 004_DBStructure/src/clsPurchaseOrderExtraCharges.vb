@@ -382,12 +382,12 @@ Public Class clsPurchaseOrderExtraCharges
             Dim typdsCharges As DataSet
             Dim typdtvCharges As DataView
             Dim typPurchaseOrderExtraCharges As cls_PurchaseOrderExtraCharges, lRowIndex As Integer
-            Dim bRecords As TrueFalseErrorType
+            Dim typTrueFalseError As TrueFalseErrorType
 
             typdsCharges = GetPurchaseOrderExtraCharges(typPurchaseOrder.ID, typConnection)
-            bRecords = typConnection.dbcConnector.DatasetIsEmpty(typdsCharges)
+            typTrueFalseError = typConnection.dbcConnector.DatasetIsEmpty(typdsCharges)
 
-            If bRecords = False Then
+            If typTrueFalseError = False Then
                 typdtvCharges = New DataView(typdsCharges.Tables(0))
 
                 ' ReDim without Preserve discards the previous entries. Count - 1 as the upper
