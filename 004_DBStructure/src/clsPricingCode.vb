@@ -224,16 +224,16 @@ Public Class clsPricingCode
 			' 3 the filter is " Numfield1 = 12 AND Numfield2 = 3".
 			Dim strSearch As String = " Numfield1 = " & lPricingCodeID
 			strSearch &= " AND Numfield2 = " & lPricingTableID
-			Dim lValue As String = ""
+			Dim sValue As String = ""
 			Select Case eFeatureFlag
 				Case enumPricingTableFeature.AllowBlanks
-					lValue = clsParamVar.GetValue(typConnection, "PRICING_CODE_TABLE_FEATURES", strSearch, ReturnTypes.Numfield3)
+					sValue = clsParamVar.GetValue(typConnection, "PRICING_CODE_TABLE_FEATURES", strSearch, ReturnTypes.Numfield3)
 				Case enumPricingTableFeature.HideInactive
-					lValue = clsParamVar.GetValue(typConnection, "PRICING_CODE_TABLE_FEATURES", strSearch, ReturnTypes.Numfield4)
+					sValue = clsParamVar.GetValue(typConnection, "PRICING_CODE_TABLE_FEATURES", strSearch, ReturnTypes.Numfield4)
 			End Select
 			' Val reads only a leading number, so an empty or non-numeric value gives 0 and
-			' the flag is False. Unknown leaves lValue empty, so it is always False.
-			bReturn = (Val(lValue.Trim) > 0)
+			' the flag is False. Unknown leaves sValue empty, so it is always False.
+			bReturn = (Val(sValue.Trim) > 0)
 
 		Catch ex As Exception
 			' After the error is reported the flag is returned as False.
