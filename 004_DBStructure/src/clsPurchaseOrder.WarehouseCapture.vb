@@ -540,11 +540,11 @@ Partial Public Class clsPurchaseOrder
 
         Try
 
-            Dim sTrolleyID As Long
+            Dim lTrolleyTypeID As Long
             Dim objClsDefaultValues As New clsDefaultValueVar(typConnection, "WMS_GEN_DEFAULTS")
-            sTrolleyID = Val(objClsDefaultValues.GetValue("TROLLEY_TYPE", EnumReturnValue.ID))
+            lTrolleyTypeID = Val(objClsDefaultValues.GetValue("TROLLEY_TYPE", EnumReturnValue.ID))
 
-            objTrolleys = clsProduct.GetProductList(typConnection, "WHERE ProductTypeID = " & sTrolleyID, False, True)
+            objTrolleys = clsProduct.GetProductList(typConnection, "WHERE ProductTypeID = " & lTrolleyTypeID, False, True)
 
             'Loop through the purchase order lines and for each quantity create a new trolley record if not already
             ' created else return an error saying that the trolley already exists
