@@ -295,13 +295,13 @@ Public Class clsPurchaseOrderCostDetailTemplate
         Dim cSQL As String
         Dim dstCheck As DataSet
         Dim typTemplateItem As cls_PurchaseOrderCostDetailTemplate
-        Dim lLastUpdated As Date
+        Dim dteLastUpdated As Date
 
         Try
             cSQL = ""
             ' Taken once so every row inserted in this pass carries the same LastUpdated. Rows
             ' that are updated instead get the server time from getdate().
-            lLastUpdated = Date.Now
+            dteLastUpdated = Date.Now
 
             ' Marks the whole group inactive first. Rows reactivated by the loop survive, and
             ' whatever is still inactive afterwards is deleted at the end. This step must run
@@ -351,7 +351,7 @@ Public Class clsPurchaseOrderCostDetailTemplate
                         .Rate1IsPercent = typPurchaseOrderCostDetail.Rate1IsPercent
                         .Rate2Multiply = typPurchaseOrderCostDetail.Rate2Multiply
                         .Rate3Divide = typPurchaseOrderCostDetail.Rate3Divide
-                        .LastUpdated = lLastUpdated
+                        .LastUpdated = dteLastUpdated
                         .UpdatedByID = typConnection.chlHandler.UserID
                         .Active = LANTAVIA.Enums.YesNoType.Yes
                         ' A reused row is updated in place so it keeps its ID. Otherwise a new row
