@@ -254,7 +254,7 @@ Public Class clsPlanningCommon
     Public Shared Function ReconcileCompletionSchedules(typBatchCard As cls_VALLATRO_BatchCard, typConnection As IConnectionVars) As Boolean
         Try
             Dim typBatchPlanning As New clsBatchPlanning(eBatchSchedulingContents.eMasterBatchAll, eBatchSchedulingType.eBatchCardsOnly, typConnection)
-            Dim lTotalBatchCardDuration As Decimal = 0
+            Dim decTotalBatchCardDuration As Decimal = 0
             Dim iDependencyDepth As Integer = 0
             Dim bUpdate As Boolean = True
             ' Cards with neither completion flag set are left untouched and count as success.
@@ -269,7 +269,7 @@ Public Class clsPlanningCommon
                 Dim lstBCPCopy As List(Of cls_VALLATRO_BatchCardPlan)
                 ' Completion lines are reconciled only when FindBatchSchedule returns False. When
                 ' it returns True, only a full completion is handled, in the ElseIf branch.
-                If typBatchPlanning.FindBatchSchedule(typConnection, lTotalBatchCardDuration) = False Then
+                If typBatchPlanning.FindBatchSchedule(typConnection, decTotalBatchCardDuration) = False Then
                     'In case the batch card is confirmed : (typBatchCard._IsCompletion = False, typBatchCard._IsPartialCompletion = True)
                     Dim decCompletedQty As Decimal = 0  'table completions total in FIF Format
                     Dim decOrigCompletedQty As Decimal = 0  'table completions total in FIF Format
