@@ -364,9 +364,9 @@ Public Class clsPlanningCommon
                             ' for 100 units plus 50 units gives 6 hours, capped at the shift
                             ' length.
                             If typMinusC.Quantity >= decCurrACtualQty Then
-                                Dim lSchedDuration As Decimal = typADDPlan.DurationHours * (1 + (decCurrACtualQty / typADDPlan.Quantity))
+                                Dim decSchedDuration As Decimal = typADDPlan.DurationHours * (1 + (decCurrACtualQty / typADDPlan.Quantity))
                                 typADDPlan.Quantity += decCurrACtualQty
-                                typADDPlan.DurationHours = lSchedDuration
+                                typADDPlan.DurationHours = decSchedDuration
                                 If typADDPlan.DurationHours > typShift.Duration.TotalHours Then typADDPlan.DurationHours = typShift.Duration.TotalHours
                                 bUpdate = clsBatchCardPlan.UpdateVALLATRO_BatchCardPlan(typADDPlan, typConnection)
                                 typMinusC.Quantity -= decCurrACtualQty
@@ -376,9 +376,9 @@ Public Class clsPlanningCommon
                                 ' With 20 remaining and 50 completed, 30 is added and those 30 are
                                 ' then taken off other plans below.
                                 Dim decCurrAddQty As Decimal = decCurrACtualQty - typMinusC.Quantity
-                                Dim lSchedDuration As Decimal = typADDPlan.DurationHours * (1 + (decCurrAddQty / typADDPlan.Quantity))
+                                Dim decSchedDuration As Decimal = typADDPlan.DurationHours * (1 + (decCurrAddQty / typADDPlan.Quantity))
                                 typADDPlan.Quantity += decCurrAddQty
-                                typADDPlan.DurationHours = lSchedDuration
+                                typADDPlan.DurationHours = decSchedDuration
                                 If typADDPlan.DurationHours > typShift.Duration.TotalHours Then typADDPlan.DurationHours = typShift.Duration.TotalHours
                                 bUpdate = clsBatchCardPlan.UpdateVALLATRO_BatchCardPlan(typADDPlan, typConnection)
                                 typMinusC.Quantity = 0
