@@ -40,7 +40,7 @@ Public Class clsPreInvoice_SalesOrder
             Dim clsCZone As New clsChargeZone
             Dim clsAreeaDiscription As New clsPickupDeliveryArea
             Dim i, j, lLineCount As Integer
-            Dim lTotalExciseAmount As Decimal = 0
+            Dim decTotalExciseAmount As Decimal = 0
             Dim typSublines As New cls_FMS_InvoiceSublines
             Dim sPackDesc As String = ""
 
@@ -131,7 +131,7 @@ Public Class clsPreInvoice_SalesOrder
                         ' Excise is totalled only over lines not flagged deleted. The extra-charge
                         ' loop below puts this total into the excise duty description, so the
                         ' lines must be processed before the charges.
-                        lTotalExciseAmount += .ExciseUnit
+                        decTotalExciseAmount += .ExciseUnit
 
                         typInvoiceHeader.InvoiceLines(lLineCount) = New cls_FMS_InvoiceLines
                         typInvoiceHeader.InvoiceLines(lLineCount).TextField1 = ._ProductCode
@@ -219,7 +219,7 @@ Public Class clsPreInvoice_SalesOrder
                                 ' %V1% in the excise duty charge description is replaced by the
                                 ' summed ExciseUnit of all kept lines. For example, 1.5 + 2.25
                                 ' gives "3.75".
-                                typInvoiceHeader.InvoiceLines(lLineCount).TextField2 = ._ChargeDesc.Replace("%V1%", CStr(lTotalExciseAmount))
+                                typInvoiceHeader.InvoiceLines(lLineCount).TextField2 = ._ChargeDesc.Replace("%V1%", CStr(decTotalExciseAmount))
                             Else
                                 typInvoiceHeader.InvoiceLines(lLineCount).TextField2 = ._ChargeDesc
                             End If
