@@ -11,32 +11,32 @@ Public Class clsSenderReceiverMapping
     ''' empty list. An exception partway through gives the rows added before it.
     ''' </summary>
     Public Shared Function Populate_TMS_SenderReceiverMappingList(ByVal dtsDataset As DataSet, typConnection As LANTAVIA.Interfaces.IConnectionVars) As List(Of LANTAVIA.Entities.cls_TMS_SenderReceiverMapping)
-        Dim tyeReturnType As List(Of LANTAVIA.Entities.cls_TMS_SenderReceiverMapping) = New List(Of LANTAVIA.Entities.cls_TMS_SenderReceiverMapping)
-        Dim sngIsEmpty As TrueFalseErrorType
-        Dim [cType] As LANTAVIA.Entities.cls_TMS_SenderReceiverMapping
+        Dim lstMappings As List(Of LANTAVIA.Entities.cls_TMS_SenderReceiverMapping) = New List(Of LANTAVIA.Entities.cls_TMS_SenderReceiverMapping)
+        Dim enmIsEmpty As TrueFalseErrorType
+        Dim typMapping As LANTAVIA.Entities.cls_TMS_SenderReceiverMapping
         Dim dtr As DataRow
         Try
-            sngIsEmpty = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
-            Select Case sngIsEmpty
+            enmIsEmpty = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
+            Select Case enmIsEmpty
                 Case TrueFalseErrorType.Is_True
                     'no records
                 Case TrueFalseErrorType.Is_False
                     'process the dataset...
                     For Each dtr In dtsDataset.Tables(0).Rows
-                        [cType] = New LANTAVIA.Entities.cls_TMS_SenderReceiverMapping
+                        typMapping = New LANTAVIA.Entities.cls_TMS_SenderReceiverMapping
                         ' CLng throws on DBNull, so ID, SenderReceiverID, EnteredByID and
                         ' LastUserID must never be null. Only the two dates are null-checked.
-                        [cType].ID = CLng(dtr.Item("ID"))
-                        [cType].AddressCode = dtr.Item("AddressCode").ToString()
-                        [cType].SenderReceiverID = CLng(dtr.Item("SenderReceiverID"))
-                        [cType].Description = dtr.Item("Description").ToString()
-                        [cType].Active = CType(dtr.Item("Active"), YesNoType)
-                        [cType].EnteredByID = CLng(dtr.Item("EnteredByID"))
+                        typMapping.ID = CLng(dtr.Item("ID"))
+                        typMapping.AddressCode = dtr.Item("AddressCode").ToString()
+                        typMapping.SenderReceiverID = CLng(dtr.Item("SenderReceiverID"))
+                        typMapping.Description = dtr.Item("Description").ToString()
+                        typMapping.Active = CType(dtr.Item("Active"), YesNoType)
+                        typMapping.EnteredByID = CLng(dtr.Item("EnteredByID"))
                         ' A null date leaves the entity's default value in place.
-                        If Not IsDBNull(dtr.Item("EnteredDate")) Then [cType].EnteredDate = CDate(dtr.Item("EnteredDate"))
-                        If Not IsDBNull(dtr.Item("LastUpdated")) Then [cType].Lastupdated = CDate(dtr.Item("LastUpdated"))
-                        [cType].LastUserID = CLng(dtr.Item("LastUserID"))
-                        tyeReturnType.Add([cType])
+                        If Not IsDBNull(dtr.Item("EnteredDate")) Then typMapping.EnteredDate = CDate(dtr.Item("EnteredDate"))
+                        If Not IsDBNull(dtr.Item("LastUpdated")) Then typMapping.Lastupdated = CDate(dtr.Item("LastUpdated"))
+                        typMapping.LastUserID = CLng(dtr.Item("LastUserID"))
+                        lstMappings.Add(typMapping)
                         dtr = Nothing
                     Next dtr
                 Case TrueFalseErrorType.ErrorHasOccured
@@ -46,7 +46,7 @@ Public Class clsSenderReceiverMapping
             typConnection.chlHandler.Err_Handler(MethodInfo.GetCurrentMethod().Name, objException, MsgBoxStyle.Critical)
         End Try
 
-        Return tyeReturnType
+        Return lstMappings
     End Function
 
     ''' <summary>
