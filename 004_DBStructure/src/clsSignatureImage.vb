@@ -15,11 +15,11 @@ Public Class clsSignatureImage
     Public Shared Function Populate_SignatureImage(dtsDataset As DataSet, typConnection As Interfaces.IConnectionVars, Optional lRow As Long = 0) As LANTAVIA.Entities.cls_SignatureImage
         Dim typSignatureImage As New LANTAVIA.Entities.cls_SignatureImage
         Try
-            Dim efExists As TrueFalseErrorType = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
+            Dim enmIsEmpty As TrueFalseErrorType = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
             ' Unavailable means the emptiness check itself failed, so the connector's stored error
             ' is reported instead of an exception.
-            If efExists <> TrueFalseErrorType.Unavailable Then
-                If efExists = TrueFalseErrorType.False Then
+            If enmIsEmpty <> TrueFalseErrorType.Unavailable Then
+                If enmIsEmpty = TrueFalseErrorType.False Then
                     With dtsDataset.Tables(0).Rows(lRow)
                         typSignatureImage.ID = .Item("ID")
                         ' A NULL ImageContent becomes Nothing, so the byte conversion is skipped.
