@@ -19,11 +19,11 @@ Public Class clsSubcontractorPaymentHeader
         Dim typSubcontractorPaymentHeader As New cls_SubcontractorPaymentHeader
         Try
             '''' Check that the DataSet is not nothing and has at least 1 table inside...
-            Dim Err As TrueFalseErrorType = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
+            Dim enmIsEmpty As TrueFalseErrorType = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
             ' DatasetIsEmpty has three outcomes: ErrorOccurred is reported below, while True
             ' (empty) falls through and leaves the object unpopulated.
-            If Err <> TrueFalseErrorType.ErrorOccurred Then
-                If Err = TrueFalseErrorType.False Then
+            If enmIsEmpty <> TrueFalseErrorType.ErrorOccurred Then
+                If enmIsEmpty = TrueFalseErrorType.False Then
                     ' An lRow past the last row throws here and ends in the Catch, returning
                     ' the empty object.
                     Dim dtrDataRow As DataRow = dtsDataset.Tables(0).Rows(lRow)
