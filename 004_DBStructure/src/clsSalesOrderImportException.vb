@@ -21,8 +21,8 @@ Public Class clsSalesOrderImportException
                                                    Optional lRow As Long = 0) As Entities.cls_SalesOrderImportExceptions
         Dim typNew = New Entities.cls_SalesOrderImportExceptions
         Try
-            Dim default_yn As Enums.TrueFalseErrorType = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
-            Select Case default_yn
+            Dim enmIsEmpty As Enums.TrueFalseErrorType = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
+            Select Case enmIsEmpty
                 Case Enums.TrueFalseErrorType.Failure
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 Case Enums.TrueFalseErrorType.True
@@ -289,8 +289,8 @@ Public Class clsSalesOrderImportException
             Dim dtsDataset As DataSet
             dtsDataset = typConnection.dbcConnector.GetDataSet(sSQL)
 
-            Dim default_yn As Enums.TrueFalseErrorType = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
-            Select Case default_yn
+            Dim enmIsEmpty As Enums.TrueFalseErrorType = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
+            Select Case enmIsEmpty
                 Case Enums.TrueFalseErrorType.Failure
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 Case Enums.TrueFalseErrorType.False
@@ -323,8 +323,8 @@ Public Class clsSalesOrderImportException
 
             dtsDataset = typConnection.dbcConnector.GetDataSet(sSQL)
 
-            Dim default_yn As Enums.TrueFalseErrorType = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
-            Select Case default_yn
+            Dim enmIsEmpty As Enums.TrueFalseErrorType = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
+            Select Case enmIsEmpty
                 Case Enums.TrueFalseErrorType.Failure
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 Case Enums.TrueFalseErrorType.False
@@ -352,8 +352,8 @@ Public Class clsSalesOrderImportException
             Dim dtsDataset As DataSet
             dtsDataset = typConnection.dbcConnector.GetDataSet(sSQL)
 
-            Dim default_yn As Enums.TrueFalseErrorType = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
-            Select Case default_yn
+            Dim enmIsEmpty As Enums.TrueFalseErrorType = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
+            Select Case enmIsEmpty
                 Case Enums.TrueFalseErrorType.Failure
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                     Exit Sub
@@ -361,9 +361,9 @@ Public Class clsSalesOrderImportException
                 ' Case Else covers both the empty and the non-empty result. With no rows the loop
                 ' runs zero times.
                 Case Else
-                    Dim x As Integer
-                    For x = 0 To dtsDataset.Tables(0).Rows.Count - 1
-                        typSalesOrder.SalesOrderImportExceptions.Add(Populate_SalesOrderImportExceptions(dtsDataset, typConnection, x))
+                    Dim iRow As Integer
+                    For iRow = 0 To dtsDataset.Tables(0).Rows.Count - 1
+                        typSalesOrder.SalesOrderImportExceptions.Add(Populate_SalesOrderImportExceptions(dtsDataset, typConnection, iRow))
                     Next
             End Select
         Catch ex As Exception
