@@ -804,10 +804,10 @@ Public Class clsTrolley
         ' The order starts physically as new but financially completed.
         typSalesOrder.FinancialStatusID = clsSalesOrderFinancialStatusVariables.GetStatusID(eSalesOrdFinancialStatus.COMPLETED, typConnection)
 
-        Dim bwsFromProduct As LANTAVIA.Entities.cls_Product = clsProduct.GetProduct(typConnection, typTrolley.ProductID, False, True)
-        Dim caProdAltUOM As LANTAVIA.Entities.cls_ProdAltUOM = clsProdAltUOM.GetProdAltUOM(typConnection, -1, bwsFromProduct.ID, bwsFromProduct.Sales_UOMID)
+        Dim typProduct As LANTAVIA.Entities.cls_Product = clsProduct.GetProduct(typConnection, typTrolley.ProductID, False, True)
+        Dim caProdAltUOM As LANTAVIA.Entities.cls_ProdAltUOM = clsProdAltUOM.GetProdAltUOM(typConnection, -1, typProduct.ID, typProduct.Sales_UOMID)
 
-        Dim caAltUOM As LANTAVIA.Entities.cls_ProdAltUOM = clsProdAltUOM.GetProdAltUOM(typConnection, -1, bwsFromProduct.ID, bwsFromProduct.SOH_UOMID)
+        Dim caAltUOM As LANTAVIA.Entities.cls_ProdAltUOM = clsProdAltUOM.GetProdAltUOM(typConnection, -1, typProduct.ID, typProduct.SOH_UOMID)
 
         ' This sizes the array to indexes 0 and 1: index 0 holds the product refill line and index
         ' 1 holds the trolley itself.
@@ -815,13 +815,13 @@ Public Class clsTrolley
 
         Dim typSOL As cls_SalesOrderLine = New cls_SalesOrderLine
         typSOL.LineNumber = "1"
-        typSOL.ProductID = bwsFromProduct.ID
-        typSOL._ProductCode = bwsFromProduct.Code
-        typSOL._ProductDesc = bwsFromProduct.LongDescription
+        typSOL.ProductID = typProduct.ID
+        typSOL._ProductCode = typProduct.Code
+        typSOL._ProductDesc = typProduct.LongDescription
         ' With no capacity recorded, the quantity is copied from the matching product line of the
         ' trolley's original sales order. If no such line exists, QtyOrdered keeps its default.
         If typTrolley.Capacity = 0 Then
-            Dim typOrigSOL = clsSalesOrderLine.GetSalesOrderLines(typTrolley.SalesOrderID, typConnection, False).ToList.Where(Function(x) x.ProductID = bwsFromProduct.ID).FirstOrDefault()
+            Dim typOrigSOL = clsSalesOrderLine.GetSalesOrderLines(typTrolley.SalesOrderID, typConnection, False).ToList.Where(Function(x) x.ProductID = typProduct.ID).FirstOrDefault()
             If typOrigSOL IsNot Nothing Then
                 typSOL.QtyOrdered = typOrigSOL.QtyOrdered
             End If
@@ -837,18 +837,18 @@ Public Class clsTrolley
         typSOL.ProductUOMID = caProdAltUOM.ID
         typSOL.DespatchDate = typSalesOrder.DeliveryDate
         typSOL.WarehouseID = typSalesOrder.WarehouseID
-        typSOL.ProductDesc = bwsFromProduct.LongDescription
+        typSOL.ProductDesc = typProduct.LongDescription
         typSalesOrder.SalesOrderLines(0) = typSOL
 
         ' Add a single trolley
-        bwsFromProduct = clsProduct.GetProduct(typConnection, typTrolley.TrolleyProductID, False, True)
-        caProdAltUOM = clsProdAltUOM.GetProdAltUOM(typConnection, -1, bwsFromProduct.ID, bwsFromProduct.Sales_UOMID)
+        typProduct = clsProduct.GetProduct(typConnection, typTrolley.TrolleyProductID, False, True)
+        caProdAltUOM = clsProdAltUOM.GetProdAltUOM(typConnection, -1, typProduct.ID, typProduct.Sales_UOMID)
 
         typSOL = New cls_SalesOrderLine
         typSOL.LineNumber = "2"
-        typSOL.ProductID = bwsFromProduct.ID
-        typSOL._ProductCode = bwsFromProduct.Code
-        typSOL._ProductDesc = bwsFromProduct.LongDescription
+        typSOL.ProductID = typProduct.ID
+        typSOL._ProductCode = typProduct.Code
+        typSOL._ProductDesc = typProduct.LongDescription
         ' Exactly one trolley is ordered, and the same 1 is used for sales and stock quantities
         ' with no unit conversion.
         typSOL.QtyOrdered = 1
@@ -857,7 +857,7 @@ Public Class clsTrolley
         typSOL.ProductUOMID = caProdAltUOM.ID
         typSOL.DespatchDate = typSalesOrder.DeliveryDate
         typSOL.WarehouseID = typSalesOrder.WarehouseID
-        typSOL.ProductDesc = bwsFromProduct.LongDescription
+        typSOL.ProductDesc = typProduct.LongDescription
         typSalesOrder.SalesOrderLines(1) = typSOL
 
         Return typSalesOrder
