@@ -18,7 +18,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
             Dim lFuelLevyConLine As Long
             Dim sPercentage As String
             Dim dictECApportion As New Dictionary(Of Long, List(Of cls_TMS_ConsignmentExtraCharges))
-            Dim dictCharges As List(Of cls_TMS_ConsignmentExtraCharges)
+            Dim lstCharges As List(Of cls_TMS_ConsignmentExtraCharges)
 
             For Each typConLine In typConsignment.ConsolidatedConsignments
                 glConLineNumber.Clear()
@@ -73,11 +73,11 @@ Partial Public Class clsTransportPricing_GeneralFreight
                                 ' with 200 of 600 gives 30 × 200/600 = 10. The clone is
                                 ' written to both Total and Rate, so the child line carries
                                 ' its share as a flat amount.
-                                Dim lapportioned As Decimal = gcmlFunction.RoundNumber(typEC.Total * CDec(typConLine.SubTotal / decTotal), -1) '-1 on the rounding
-                                decTotalApportioned += lapportioned
+                                Dim decApportioned As Decimal = gcmlFunction.RoundNumber(typEC.Total * CDec(typConLine.SubTotal / decTotal), -1) '-1 on the rounding
+                                decTotalApportioned += decApportioned
                                 typFuelLevyEC = typEC.Clone
-                                typFuelLevyEC.Total = lapportioned
-                                typFuelLevyEC.Rate = lapportioned
+                                typFuelLevyEC.Total = decApportioned
+                                typFuelLevyEC.Rate = decApportioned
                                 ReDim Preserve typConLine.ExtraChargeLines(typConLine.ExtraChargeLines.Length)
                                 typConLine.ExtraChargeLines(typConLine.ExtraChargeLines.Length - 1) = typFuelLevyEC
                             End If
@@ -95,8 +95,8 @@ Partial Public Class clsTransportPricing_GeneralFreight
                                     If dictECApportion.ContainsKey(typConLine.ID) = False Then
                                         dictECApportion.Add(typConLine.ID, New List(Of cls_TMS_ConsignmentExtraCharges))
                                     End If
-                                    dictCharges = dictECApportion(typConLine.ID)
-                                    dictCharges.Add(typECLine)
+                                    lstCharges = dictECApportion(typConLine.ID)
+                                    lstCharges.Add(typECLine)
                                 End If
                             Next
                         End If
