@@ -689,8 +689,8 @@ Public Class clsStockForecast
         Dim decSalesAvgDailyUse As Decimal = 0
         Dim sSOStatus As String = ""
         Dim decSOHQty As Decimal = 0
-        Dim decPrevProductID As Long = 0
-        Dim decThisProductID As Long = 0
+        Dim lPrevProductID As Long = 0
+        Dim lThisProductID As Long = 0
 
         Dim rowNew As DataRow
         Dim rowSO As DataRow
@@ -712,7 +712,7 @@ Public Class clsStockForecast
             _dteMFGStartForecast = GetDteMFGStartForecast(typConnection, dteUpToDate, lWarehouseID)
 
             For Each rowData As DataRowView In DtvDetails
-                decThisProductID = rowData.Item("ProductID")
+                lThisProductID = rowData.Item("ProductID")
 
                 ' With no ETADate, the row is treated as dated yesterday. That means no daily rows
                 ' (which start today) are placed before it.
@@ -735,7 +735,7 @@ Public Class clsStockForecast
 
                 ' First row of a new product: the average totals start from the product's own
                 ' NetStockAmt and NetTotalQty, not from the previous product's values.
-                If decThisProductID <> decPrevProductID Then
+                If lThisProductID <> lPrevProductID Then
                     decSalesAvgDailyUse = CDec(rowData.Item("FcstAvgDailyUseSales"))
                     decMFGAvgDailyUse = CDec(rowData.Item("FcstAvgDailyUseMFG"))
 
@@ -768,7 +768,7 @@ Line39:
                     ' For the first daily row of a product, the layout comes from the real row.
                     ' rowSO is then reseeded with that row's totals, so the average total starts
                     ' from the function's stock figure.
-                    If decPrevProductID = decThisProductID Then
+                    If lPrevProductID = lThisProductID Then
                         CopyRowDetails(typConnection, rowSO, rowNew)
                     Else
                         CopyRowDetails(typConnection, rowData.Row, rowNew)
@@ -779,9 +779,9 @@ Line39:
                         rowSO.Item("NetTotalQtyAvg") = rowData.Item("NetTotalQty")
                     End If
 
-                    decPrevProductID = decThisProductID
+                    lPrevProductID = lThisProductID
 
-                    rowNew.Item("ProductID") = decThisProductID
+                    rowNew.Item("ProductID") = lThisProductID
                     rowNew.Item("LineType") = LANTAVIA.Enums.StockForecastSummaryType.CalcForecast
                     rowNew.Item("DocumentType") = eForecastDocumentType.CalcStockMovement
                     rowNew.Item("DocumentTypeDesc") = "Daily Forecast"
@@ -902,7 +902,7 @@ LineNext:
                 rowData.Item("NetStockAmtAvg") = rowSO.Item("NetStockAmtAvg") + rowData.Item("StockIn") + rowData.Item("WIPQty") + rowData.Item("StockOutAvg")
                 rowData.Item("NetTotalQtyAvg") = rowData.Item("NetStockAmtAvg") + rowData.Item("NetWIPQty")
 
-                decPrevProductID = decThisProductID
+                lPrevProductID = lThisProductID
                 ' rowSO becomes this row, so the next daily or real row builds on it.
                 CopyRowDetails(typConnection, rowData.Row, rowSO)
             Next
