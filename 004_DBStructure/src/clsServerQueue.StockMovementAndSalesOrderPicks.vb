@@ -127,12 +127,12 @@ Partial Public Class clsServerQueue
                 typBatchDet.FromProdWHBatchBinID = llFromProdWHBatchBinID
                 typBatchDet.GradeID = typBatchDetailLine("GradeID")
                 If Not IsDBNull(typBatchDetailLine("MfgDate")) Then
-                    Dim strDate As Date = typBatchDetailLine("MfgDate")
-                    typBatchDet.MfgDate = strDate
+                    Dim dteMfgDate As Date = typBatchDetailLine("MfgDate")
+                    typBatchDet.MfgDate = dteMfgDate
                 End If
                 If Not IsDBNull(typBatchDetailLine("UseByDate")) Then
-                    Dim strUBD As Date = typBatchDetailLine("UseByDate")
-                    typBatchDet.UseByDate = strUBD
+                    Dim dteUseByDate As Date = typBatchDetailLine("UseByDate")
+                    typBatchDet.UseByDate = dteUseByDate
                 End If
                 typBatchDet.NewGradeID = typBatchDetailLine("NewGradeID")
                 typBatchDet.ProductID = typBatchDetailLine("ProductID")
