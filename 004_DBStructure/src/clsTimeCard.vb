@@ -660,7 +660,7 @@ Public Class clsTimeCard
 		Try
 
 			'Use an ephemeral shift since global shifts can be altered
-			Dim lCompletions As DataSet
+			Dim dtsCompletions As DataSet
 			Dim dchCompletions As DataSet
 			Dim typEphemeralShift As cls_Shift = typShift.Clone
 			Dim decTotalBatchCardQty As New SortedList(Of Long, Decimal)
@@ -730,7 +730,7 @@ Public Class clsTimeCard
 
 			End If
 
-			lCompletions = GetDatasetCompletionsGrouped(typEphemeralShift.StartTime,
+			dtsCompletions = GetDatasetCompletionsGrouped(typEphemeralShift.StartTime,
 													typWorkCentre.ID,
 													typEphemeralShift.ID, typConnection)
 
@@ -740,7 +740,7 @@ Public Class clsTimeCard
 
 			' An error stops here. Completions give a split by batch. No completions leaves only
 			' non-specific labour to book.
-			Select Case typConnection.dbcConnector.DatasetIsEmpty(lCompletions)
+			Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsCompletions)
 				Case TrueFalseErrorType.Error_Occurred
 					typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
 					bResult = False
@@ -759,7 +759,7 @@ Public Class clsTimeCard
 					'labour cost accurately.
 					Select Case enmTimeCardAutoMethod
 						Case eTimeCardAutoMethod.Standardised
-							decTotalBatchCardQty = GetStandardisedBatchCardDurations(lCompletions.Tables(0).DefaultView, typConnection)
+							decTotalBatchCardQty = GetStandardisedBatchCardDurations(dtsCompletions.Tables(0).DefaultView, typConnection)
 
 						Case eTimeCardAutoMethod.Realistic
 							decTotalBatchCardQty = GetRealisticBatchCardDurations(dchCompletions.Tables(0).DefaultView, typConnection)
