@@ -211,7 +211,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
         Try
             Dim decMaxAboveMax As Decimal
             Dim decTotalWeight As Decimal
-            Dim lTotalUnitQty As Decimal
+            Dim decTotalUnitQty As Decimal
             Dim sMessage As String = ""
             Dim collCommodities As New Dictionary(Of Long, Decimal), collUnitQty As New Dictionary(Of Long, Decimal)
             Dim bCheckMaxPerUnit As Boolean
@@ -268,12 +268,12 @@ Partial Public Class clsTransportPricing_GeneralFreight
                 ' A zero UnitQty falls back to Items. Pallet-space commodities may replace it
                 ' further down.
                 If unitQty = 0 Then unitQty = typLine.Items
-                Dim decValue As Long = typDefaults.GetValue_DefaultValue("ENABLE_ITEM_LYING_DOWN")
+                Dim lItemLyingDown As Long = typDefaults.GetValue_DefaultValue("ENABLE_ITEM_LYING_DOWN")
                 ' Sorting both lists descending lets the largest line dimension meet the largest
                 ' limit, so an item may be turned to fit. Example: a 120 x 80 x 200 line against
                 ' limits 100, 150, 210 fails unsorted (length 120 > 100), but sorted gives
                 ' 200/120/80 against 210/150/100 and passes.
-                If decValue = clsYesNoVar.Yes(_typConnection) Then 'if Item lying down allowed we orderes the maxdimensions and the line-Dimensions in reverse order so that the bigger items can lay down. The comparison can be done one-on-one then. 
+                If lItemLyingDown = clsYesNoVar.Yes(_typConnection) Then 'if Item lying down allowed we orderes the maxdimensions and the line-Dimensions in reverse order so that the bigger items can lay down. The comparison can be done one-on-one then. 
                     dimensions = dimensions.OrderByDescending(Function(x) x.Value).ToList()
                     maxDimensions = maxDimensions.OrderByDescending(Function(x) x).ToList()
                 End If
@@ -330,7 +330,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                     End If
 
                     maxDimensions = New List(Of Integer)({typCommodity.NumField6, typCommodity.NumField7, typCommodity.NumField8})
-                    If decValue = clsYesNoVar.Yes(_typConnection) Then 'if Item lying down allowed we orderes the maxdimensions and the line-Dimensions in reverse order so that the bigger items can lay down. The comparison can be done one-on-one then. 
+                    If lItemLyingDown = clsYesNoVar.Yes(_typConnection) Then 'if Item lying down allowed we orderes the maxdimensions and the line-Dimensions in reverse order so that the bigger items can lay down. The comparison can be done one-on-one then. 
                         maxDimensions = maxDimensions.OrderByDescending(Function(x) x).ToList()
                     End If
 
@@ -410,7 +410,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                 'add the total number and weight for commodities on this consignment.
                 If bUseMaxTotalWeight Then 'if needed, we add the unit weight of each commodity to the total consignment weight. If bCubicOnly is true, then the dimensions are ignored and set dimensions are bypassed.
                     ' Sums every line, since the per-line weight check is skipped in this mode.
-                    lTotalUnitQty += unitQty
+                    decTotalUnitQty += unitQty
                     decTotalWeight += typLine.Weight
                 End If
 
@@ -430,11 +430,11 @@ Partial Public Class clsTransportPricing_GeneralFreight
             Next
 
             'part 2 perform: test of consignment total
-            If bUseMaxTotalWeight AndAlso lTotalUnitQty <> 0 AndAlso gcmlFunction.RoundNumber(decTotalWeight / lTotalUnitQty, 0) > decMaxAboveMax Then
+            If bUseMaxTotalWeight AndAlso decTotalUnitQty <> 0 AndAlso gcmlFunction.RoundNumber(decTotalWeight / decTotalUnitQty, 0) > decMaxAboveMax Then
                 ' Compares the average weight per unit over all lines with the largest commodity
                 ' maximum. Example: 900 kg over 2 units gives 450 against a maximum of 400, so
                 ' every line loses its commodity.
-                sMessage = _typConnection.chlHandler.GetMLMessage("clsTransportPricing_GeneralFreight_8", {gcmlFunction.RoundNumber(decTotalWeight / lTotalUnitQty, 0), Convert.ToDouble(decMaxAboveMax)})
+                sMessage = _typConnection.chlHandler.GetMLMessage("clsTransportPricing_GeneralFreight_8", {gcmlFunction.RoundNumber(decTotalWeight / decTotalUnitQty, 0), Convert.ToDouble(decMaxAboveMax)})
 
                 For Each typCommLine As cls_TMS_ConsignmentLine In typConsignment.ConsignmentLines
                     If typCommLine.CommodityID > 0 Then
