@@ -14,7 +14,7 @@ Partial Public Class clsTMSPOD
     ''' per manifest. Nothing is sent when the query returns no rows.
     ''' </summary>
     Public Shared Sub SendDepotRejectPickupAlert(lstPOPIDs As List(Of Long), typConnection As IConnectionVars)
-        Dim SBQL As StringBuilder
+        Dim sbSQL As StringBuilder
         Dim strMessage As String
         Dim dstDataSet As DataSet
         Dim strTypeofAlerts As String
@@ -31,7 +31,7 @@ Partial Public Class clsTMSPOD
         Try
             strConsigmentList = ""
 
-            SBQL = New StringBuilder
+            sbSQL = New StringBuilder
             strMessage = ""
             strSenderFromEmailAddress = ""
             strReceiverToEmailAddress = ""
@@ -52,80 +52,80 @@ Partial Public Class clsTMSPOD
                 strConsigmentList &= IIf(strConsigmentList = "", "", ",") & lng
             Next
 
-            SBQL.AppendLine("   Select DISTINCT                                                                                                                        ")
-            SBQL.AppendLine("    TMS_Manifest.ID AS ManifestID                                                                                                                 ")
-            SBQL.AppendLine("    , TMS_Manifest.ManifestNumber                                                                                                                 ")
-            SBQL.AppendLine("    , TMS_Depot.ID AS DepotID                                                                                                                     ")
-            SBQL.AppendLine("    , TMS_Depot.Code AS DepotName                                                                                                                 ")
-            SBQL.AppendLine(", ISNULL(DeliveryRun.Code,'') AS DeliveryRun                                                                                                      ")
-            SBQL.AppendLine("    , TMS_Driver.Name AS DriverName                                                                                                               ")
-            SBQL.AppendLine("    , TMS_VehicleType.Code AS VehicleType                                                                                                         ")
-            SBQL.AppendLine("    , ISNULL(Creditor.Code,'') as SubContractor                                                                                                   ")
-            SBQL.AppendLine("    , TMS_Consignment.Consignment_Number AS ConsignmentNumber                                                                                     ")
-            SBQL.AppendLine("    , TMS_Consignment.Consignment_Reference AS ConsignmentReference                                                                               ")
-            SBQL.AppendLine("    , Debtor.DebtorNo                                                                                                                             ")
-            SBQL.AppendLine("    , SenderReceiver.Name AS ReceiverName                                                                                                         ")
-            SBQL.AppendLine("    , CASE WHEN TMS_Consignment.ReceiverManAddress = 1 THEN ReceiverManualAddress.Suburb ELSE ReceiverAutoAddress.Suburb END AS ReceiverSuburb    ")
-            SBQL.AppendLine("    , pRejectReason.Description AS RejectReason    ")
-            SBQL.AppendLine("    , TMS_POP.ReasonNote AS ReasonNote      ")
-            SBQL.AppendLine("    , TMS_Manifest.FromDepotID                                                                                                                    ")
+            sbSQL.AppendLine("   Select DISTINCT                                                                                                                        ")
+            sbSQL.AppendLine("    TMS_Manifest.ID AS ManifestID                                                                                                                 ")
+            sbSQL.AppendLine("    , TMS_Manifest.ManifestNumber                                                                                                                 ")
+            sbSQL.AppendLine("    , TMS_Depot.ID AS DepotID                                                                                                                     ")
+            sbSQL.AppendLine("    , TMS_Depot.Code AS DepotName                                                                                                                 ")
+            sbSQL.AppendLine(", ISNULL(DeliveryRun.Code,'') AS DeliveryRun                                                                                                      ")
+            sbSQL.AppendLine("    , TMS_Driver.Name AS DriverName                                                                                                               ")
+            sbSQL.AppendLine("    , TMS_VehicleType.Code AS VehicleType                                                                                                         ")
+            sbSQL.AppendLine("    , ISNULL(Creditor.Code,'') as SubContractor                                                                                                   ")
+            sbSQL.AppendLine("    , TMS_Consignment.Consignment_Number AS ConsignmentNumber                                                                                     ")
+            sbSQL.AppendLine("    , TMS_Consignment.Consignment_Reference AS ConsignmentReference                                                                               ")
+            sbSQL.AppendLine("    , Debtor.DebtorNo                                                                                                                             ")
+            sbSQL.AppendLine("    , SenderReceiver.Name AS ReceiverName                                                                                                         ")
+            sbSQL.AppendLine("    , CASE WHEN TMS_Consignment.ReceiverManAddress = 1 THEN ReceiverManualAddress.Suburb ELSE ReceiverAutoAddress.Suburb END AS ReceiverSuburb    ")
+            sbSQL.AppendLine("    , pRejectReason.Description AS RejectReason    ")
+            sbSQL.AppendLine("    , TMS_POP.ReasonNote AS ReasonNote      ")
+            sbSQL.AppendLine("    , TMS_Manifest.FromDepotID                                                                                                                    ")
             ' Item lines are counted per grouped row. Because of the LEFT join, a POP with no item
             ' lines counts 0.
-            SBQL.AppendLine("    , Count(DISTINCT TMS_POP_CNItemLine.CNItemLineID) AS Lines        ")
+            sbSQL.AppendLine("    , Count(DISTINCT TMS_POP_CNItemLine.CNItemLineID) AS Lines        ")
             ' The depot's own Email rows are ordered by IsDefault descending, so the default
             ' address wins over others. If the depot has no Email row, this yields NULL and the
             ' send step reports an error.
-            SBQL.AppendLine("    , (SELECT TOP (1) EmailAddress                                                                                                                ")
-            SBQL.AppendLine("       From Email                                                                                                                                 ")
-            SBQL.AppendLine("       Where (ReferenceType = " & ReferenceType.WAREHOUSE & ") And (ReferenceID = TMS_Depot.ID)                                                                                 ")
-            SBQL.AppendLine("       Order By IsDefault DESC) As EmailAddress                                                                                                   ")
-            SBQL.AppendLine("    From tms_pop                                                                                                                                  ")
-            SBQL.AppendLine("    Left Join TMS_POP_CNItemLine On TMS_POP.ID = TMS_POP_CNItemLine.POPID          ")
-            SBQL.AppendLine("    Left Join TMS_Manifest On TMS_Manifest.ID = tms_pop.ManifestID                                                                                ")
-            SBQL.AppendLine("    Left Join TMS_Depot On TMS_Depot.ID = TMS_Manifest.FromDepotID                                                                                ")
-            SBQL.AppendLine("    Left Join TMS_Consignment On TMS_Consignment.ID = tms_pop.ConsignmentID                                                                       ")
-            SBQL.AppendLine("    Left Join DeliveryRun On DeliveryRun.ID = TMS_Manifest.DeliveryRunID                                                                          ")
-            SBQL.AppendLine("    Left Join TMS_Driver On TMS_Driver.ID = TMS_Manifest.DriverID                                                                                 ")
-            SBQL.AppendLine("    Left Join TMS_VehicleType On TMS_VehicleType.ID = TMS_Manifest.VehicleTypeID                                                                  ")
-            SBQL.AppendLine("    Left Join TMS_SubContractor On TMS_SubContractor.ID = TMS_Manifest.SubContractorID                                                            ")
-            SBQL.AppendLine("    Left Join Creditor On Creditor.ID = TMS_SubContractor.CreditorID                                                                              ")
-            SBQL.AppendLine("    Left Join Debtor On Debtor.ID = TMS_Consignment.DebtorID                                                                                      ")
-            SBQL.AppendLine("    Left Join Address As ReceiverManualAddress On ReceiverManualAddress.ID = ReceiverAddressID                                                    ")
-            SBQL.AppendLine("    Left Join SenderReceiver On SenderReceiver.ID = TMS_Consignment.ReceiverID                                                                    ")
-            SBQL.AppendLine("    Left Join Address As ReceiverAutoAddress On ReceiverAutoAddress.ID = SenderReceiver.AddressID                                                 ")
-            SBQL.AppendLine("                                                                                                                                                  ")
+            sbSQL.AppendLine("    , (SELECT TOP (1) EmailAddress                                                                                                                ")
+            sbSQL.AppendLine("       From Email                                                                                                                                 ")
+            sbSQL.AppendLine("       Where (ReferenceType = " & ReferenceType.WAREHOUSE & ") And (ReferenceID = TMS_Depot.ID)                                                                                 ")
+            sbSQL.AppendLine("       Order By IsDefault DESC) As EmailAddress                                                                                                   ")
+            sbSQL.AppendLine("    From tms_pop                                                                                                                                  ")
+            sbSQL.AppendLine("    Left Join TMS_POP_CNItemLine On TMS_POP.ID = TMS_POP_CNItemLine.POPID          ")
+            sbSQL.AppendLine("    Left Join TMS_Manifest On TMS_Manifest.ID = tms_pop.ManifestID                                                                                ")
+            sbSQL.AppendLine("    Left Join TMS_Depot On TMS_Depot.ID = TMS_Manifest.FromDepotID                                                                                ")
+            sbSQL.AppendLine("    Left Join TMS_Consignment On TMS_Consignment.ID = tms_pop.ConsignmentID                                                                       ")
+            sbSQL.AppendLine("    Left Join DeliveryRun On DeliveryRun.ID = TMS_Manifest.DeliveryRunID                                                                          ")
+            sbSQL.AppendLine("    Left Join TMS_Driver On TMS_Driver.ID = TMS_Manifest.DriverID                                                                                 ")
+            sbSQL.AppendLine("    Left Join TMS_VehicleType On TMS_VehicleType.ID = TMS_Manifest.VehicleTypeID                                                                  ")
+            sbSQL.AppendLine("    Left Join TMS_SubContractor On TMS_SubContractor.ID = TMS_Manifest.SubContractorID                                                            ")
+            sbSQL.AppendLine("    Left Join Creditor On Creditor.ID = TMS_SubContractor.CreditorID                                                                              ")
+            sbSQL.AppendLine("    Left Join Debtor On Debtor.ID = TMS_Consignment.DebtorID                                                                                      ")
+            sbSQL.AppendLine("    Left Join Address As ReceiverManualAddress On ReceiverManualAddress.ID = ReceiverAddressID                                                    ")
+            sbSQL.AppendLine("    Left Join SenderReceiver On SenderReceiver.ID = TMS_Consignment.ReceiverID                                                                    ")
+            sbSQL.AppendLine("    Left Join Address As ReceiverAutoAddress On ReceiverAutoAddress.ID = SenderReceiver.AddressID                                                 ")
+            sbSQL.AppendLine("                                                                                                                                                  ")
             ' Although the joins above are LEFT joins, this INNER join drops every POP row whose
             ' ReasonID is not a PDA_REJECT_PICKUP_REASON param. Such rows never appear in the
             ' email.
-            SBQL.AppendLine("    INNER Join param pRejectReason On pRejectReason.ID = TMS_POP.ReasonID And pRejectReason.Param = 'PDA_REJECT_PICKUP_REASON'                    ")
-            SBQL.AppendLine("       WHERE TMS_POP.id In ( " & strConsigmentList & " )                                                                                          ")
+            sbSQL.AppendLine("    INNER Join param pRejectReason On pRejectReason.ID = TMS_POP.ReasonID And pRejectReason.Param = 'PDA_REJECT_PICKUP_REASON'                    ")
+            sbSQL.AppendLine("       WHERE TMS_POP.id In ( " & strConsigmentList & " )                                                                                          ")
             ' Every non-aggregated expression in the SELECT must appear here. This includes
             ' ReceiverManAddress and both suburbs that feed the CASE; dropping one makes the query
             ' fail.
-            SBQL.AppendLine("       GROUP BY dbo.TMS_Manifest.ID                                                                                                               ")
-            SBQL.AppendLine("       , TMS_Manifest.ManifestNumber                                                                                                              ")
-            SBQL.AppendLine("       , TMS_Depot.ID                                                                                                                             ")
-            SBQL.AppendLine("       , TMS_Depot.Code                                                                                                                           ")
-            SBQL.AppendLine("       , ISNULL(DeliveryRun.Code, '')                                                                                                                    ")
-            SBQL.AppendLine("       , TMS_Driver.Name                                                                                                                          ")
-            SBQL.AppendLine("       , TMS_VehicleType.Code                                                                                                                     ")
-            SBQL.AppendLine("       , ISNULL(Creditor.Code, '')                                                                                                                ")
-            SBQL.AppendLine("       , TMS_Consignment.Consignment_Number                                                                                                       ")
-            SBQL.AppendLine("       , TMS_Consignment.Consignment_Reference                                                                                                    ")
-            SBQL.AppendLine("       , Debtor.DebtorNo                                                                                                                          ")
-            SBQL.AppendLine("       , SenderReceiver.Name                                                                                                                      ")
-            SBQL.AppendLine("       , pRejectReason.Description ")
-            SBQL.AppendLine("       , TMS_POP.ReasonNote ")
-            SBQL.AppendLine("       , TMS_Manifest.FromDepotID                                                                                                                 ")
-            SBQL.AppendLine("       , TMS_Consignment.ReceiverManAddress                                                                                                       ")
-            SBQL.AppendLine("       , ReceiverManualAddress.Suburb                                                                                                             ")
-            SBQL.AppendLine("       , ReceiverAutoAddress.Suburb                                                                                                               ")
+            sbSQL.AppendLine("       GROUP BY dbo.TMS_Manifest.ID                                                                                                               ")
+            sbSQL.AppendLine("       , TMS_Manifest.ManifestNumber                                                                                                              ")
+            sbSQL.AppendLine("       , TMS_Depot.ID                                                                                                                             ")
+            sbSQL.AppendLine("       , TMS_Depot.Code                                                                                                                           ")
+            sbSQL.AppendLine("       , ISNULL(DeliveryRun.Code, '')                                                                                                                    ")
+            sbSQL.AppendLine("       , TMS_Driver.Name                                                                                                                          ")
+            sbSQL.AppendLine("       , TMS_VehicleType.Code                                                                                                                     ")
+            sbSQL.AppendLine("       , ISNULL(Creditor.Code, '')                                                                                                                ")
+            sbSQL.AppendLine("       , TMS_Consignment.Consignment_Number                                                                                                       ")
+            sbSQL.AppendLine("       , TMS_Consignment.Consignment_Reference                                                                                                    ")
+            sbSQL.AppendLine("       , Debtor.DebtorNo                                                                                                                          ")
+            sbSQL.AppendLine("       , SenderReceiver.Name                                                                                                                      ")
+            sbSQL.AppendLine("       , pRejectReason.Description ")
+            sbSQL.AppendLine("       , TMS_POP.ReasonNote ")
+            sbSQL.AppendLine("       , TMS_Manifest.FromDepotID                                                                                                                 ")
+            sbSQL.AppendLine("       , TMS_Consignment.ReceiverManAddress                                                                                                       ")
+            sbSQL.AppendLine("       , ReceiverManualAddress.Suburb                                                                                                             ")
+            sbSQL.AppendLine("       , ReceiverAutoAddress.Suburb                                                                                                               ")
             ' The loop below relies on this order. A change of DepotName starts a new email, and a
             ' change of ManifestID starts a new pair of tables, so rows of one depot and one
             ' manifest must arrive together.
-            SBQL.AppendLine("    order by tms_manifest.fromdepotid, tms_manifest.id                                                                                            ")
+            sbSQL.AppendLine("    order by tms_manifest.fromdepotid, tms_manifest.id                                                                                            ")
 
-            dstDataSet = typConnection.dbcConnector.GetDataSet(SBQL.ToString)
+            dstDataSet = typConnection.dbcConnector.GetDataSet(sbSQL.ToString)
             enumTrueFalseError = typConnection.dbcConnector.DatasetIsEmpty(dstDataSet)
 
             Select Case enumTrueFalseError
