@@ -29,7 +29,7 @@ Partial Public Class clsTMSPOD
             Dim dictConsignFreightTypeManifestLines As New Dictionary(Of Long, List(Of Long))
             Dim lstLinesToRemove As New List(Of Long)
             Dim typTrackingParams As New clsTrackingParams(typConnection)
-            Dim dsar As DataSet
+            Dim dsQueueItems As DataSet
             Dim lLowerFreightTypeID As Long
             Dim lUserID As Long = 0
             Dim sConsignmentNumber As String = ""
@@ -57,9 +57,9 @@ Partial Public Class clsTMSPOD
             sSQL &= " LEFT JOIN TMS_Consignment ON TMS_Consignment.ID = PUQI.ConsignmentID "
             sSQL &= " WHERE PUQI.PDAUID=" & typConnection.dbcConnector.Str2SQL(sPDAUID)
 
-            dsar = typConnection.dbcConnector.GetDataSet(sSQL)
+            dsQueueItems = typConnection.dbcConnector.GetDataSet(sSQL)
             ' With no queue items there is nothing to sign against, so no POD is created.
-            If typConnection.dbcConnector.DatasetIsEmpty(dsar) Then
+            If typConnection.dbcConnector.DatasetIsEmpty(dsQueueItems) Then
                 Return False
             End If
 
@@ -75,8 +75,8 @@ Partial Public Class clsTMSPOD
             tmpPOD.PDAUID = sPDAUID
             ' The POD header takes its consignment and manifest from the first queue item only,
             ' even when the items span several consignments. The per-item rows carry the rest.
-            tmpPOD.ConsignmentID = CLng(dsar.Tables(0).Rows(0).Item("ConsignmentID"))
-            tmpPOD.ManifestID = CLng(dsar.Tables(0).Rows(0).Item("ManifestID"))
+            tmpPOD.ConsignmentID = CLng(dsQueueItems.Tables(0).Rows(0).Item("ConsignmentID"))
+            tmpPOD.ManifestID = CLng(dsQueueItems.Tables(0).Rows(0).Item("ManifestID"))
             If Not IsDBNull(rowQueue.Item("Arrived")) Then
                 tmpPOD.DateArrived = CDate(rowQueue.Item("Arrived"))
             End If
@@ -118,8 +118,8 @@ Partial Public Class clsTMSPOD
             lstPODIDs.Add(lNewID)
             ' Passed to CheckLock with each consignment's lock check.
             Dim lMinutesToUnlock As Long = clsClientPreferences.GetClientPrefDefaultID("MINUTES_TO_UNLOCK_CONSIGNMENT_BY_SERVER", typConnection)
-            For Each rowData As DataRow In dsar.Tables(0).Rows
-                Dim dsar3 As DataSet
+            For Each rowData As DataRow In dsQueueItems.Tables(0).Rows
+                Dim dsManifestLine As DataSet
                 Dim lManifestLineID As Long = 0
                 trow_CNItemLine = New cls_TMS_POD_CNItemLine
                 trow_CNItemLine.PODID = lNewID
@@ -141,9 +141,9 @@ Partial Public Class clsTMSPOD
                         sSQL &= "AND TMS_ManifestLine.CNItemLineID = " & rowData.Item("CNItemLineID")
                         sSQL &= "AND TMS_ManifestLine.ConsignmentID = " & rowData.Item("ConsignmentID")
                         sSQL &= "AND TMS_ManifestLine.TransportPackageID = " & rowData.Item("TransportPackageID")
-                        dsar3 = typConnection.dbcConnector.GetDataSet(sSQL)
-                        If typConnection.dbcConnector.DatasetIsEmpty(dsar3) = TrueFalseErrorType.False Then
-                            lManifestLineID = CLng(Val(dsar3.Tables(0).Rows(0).Item("ID").ToString))
+                        dsManifestLine = typConnection.dbcConnector.GetDataSet(sSQL)
+                        If typConnection.dbcConnector.DatasetIsEmpty(dsManifestLine) = TrueFalseErrorType.False Then
+                            lManifestLineID = CLng(Val(dsManifestLine.Tables(0).Rows(0).Item("ID").ToString))
                         End If
                     End If
                 End If
