@@ -194,7 +194,7 @@ Partial Public Class clsTMSPOD
             Dim lstConsignmentIDs As New List(Of Long)
             Dim lstManifestIDs As New List(Of Long)
             Dim lstLocalManifestID As New List(Of Long)
-            Dim ds2 As DataSet
+            Dim dsQueuedManifests As DataSet
             lUserID = typConnection.chlHandler.UserID
             Dim lGetUserID As Long = 0
             Dim bAutoCompleteManifest As Boolean
@@ -232,12 +232,12 @@ Partial Public Class clsTMSPOD
                     sSQL &= "INNER JOIN PDA_UpdateQueue ON PDA_UpdateQueue.PDAUID = PDA_UpdateQueueItems.PDAUID "
                     sSQL &= "GROUP BY PDA_UpdateQueueItems.ManifestID"
 
-                    ds2 = typConnection.dbcConnector.GetDataSet(sSQL)
-                    For Each dr As DataRow In ds2.Tables(0).Rows
+                    dsQueuedManifests = typConnection.dbcConnector.GetDataSet(sSQL)
+                    For Each dr As DataRow In dsQueuedManifests.Tables(0).Rows
                         lstManifestIDs.Add(CLng(dr("ManifestID")))
                     Next
                     If bAutoCompleteManifest Then
-                        For Each dr As DataRow In ds2.Tables(0).Rows
+                        For Each dr As DataRow In dsQueuedManifests.Tables(0).Rows
                             lstLocalManifestID.Add(CLng(dr("ManifestID")))
                         Next
                     End If
