@@ -157,8 +157,8 @@ Public Class clsSyncConfig
     Public Shared Function GetSyncConfigs(typConnection As LANTAVIA.Interfaces.IConnectionVars, Optional sSyncConfigGUID As String = "") As List(Of cls_SyncConfig)
         Try
             Dim lstSyncConfigs As New List(Of cls_SyncConfig)
-            Dim sSyncConfigTable As DataTable = GetSyncConfigData(typConnection, sSyncConfigGUID).Tables(0)
-            For Each drDataRow As DataRow In sSyncConfigTable.Rows
+            Dim tblSyncConfigTable As DataTable = GetSyncConfigData(typConnection, sSyncConfigGUID).Tables(0)
+            For Each drDataRow As DataRow In tblSyncConfigTable.Rows
                 Dim typFullSyncConfig As New cls_SyncConfig
                 typFullSyncConfig = GetSyncConfigSingle(typConnection, drDataRow)
                 If typFullSyncConfig IsNot Nothing Then lstSyncConfigs.Add(typFullSyncConfig)
@@ -1895,8 +1895,8 @@ Public Class clsSyncConfig
                     stbLookupTableDependants.AppendLine(" )")
                     Dim sLookupTableDependants As String = stbLookupTableDependants.ToString
 
-                    Dim dtsLookupTableDependants As DataTable = typConnection.dbcConnector.GetDataTable(sLookupTableDependants)
-                    For Each drDependantRow As DataRow In dtsLookupTableDependants.Rows
+                    Dim dtLookupTableDependants As DataTable = typConnection.dbcConnector.GetDataTable(sLookupTableDependants)
+                    For Each drDependantRow As DataRow In dtLookupTableDependants.Rows
                         Dim dependantClassName As String = String.Empty
                         dependantClassName = drDependantRow.Item("TableName").ToString
                         dependantField.DependantClasses.Add(New cls_Sync.DependantClass With {.Name = dependantClassName})
@@ -1906,7 +1906,7 @@ Public Class clsSyncConfig
                             syncClassConfig.SyncConfigDependantClasses.Add(dependantConfig)
                         End If
                     Next
-                    If dtsLookupTableDependants IsNot Nothing AndAlso dtsLookupTableDependants.Rows.Count = 0 Then
+                    If dtLookupTableDependants IsNot Nothing AndAlso dtLookupTableDependants.Rows.Count = 0 Then
                         dependantField.DependantClasses.Add(New cls_Sync.DependantClass With {.Name = "Param"})
                     End If
                 Next
