@@ -1044,12 +1044,12 @@ Public Class clsThaiTax_Detail
             SetCommonVariables(typConnection)
             ReDim arrTaxDetail(-1)
 
-            Dim dtsPromptPaymentLine As DataTable
+            Dim dtPromptPaymentLine As DataTable
             Dim lNextIndex As Integer
             Dim typTaxCode As cls_Param
 
-            dtsPromptPaymentLine = clsPromptPaymentLine.GetPromptPaymentLinesDataset(typPromptPayment.ID, typConnection).Tables(0)
-            With dtsPromptPaymentLine
+            dtPromptPaymentLine = clsPromptPaymentLine.GetPromptPaymentLinesDataset(typPromptPayment.ID, typConnection).Tables(0)
+            With dtPromptPaymentLine
                 For indx As Integer = 0 To .Rows.Count - 1
                     ' Lines with no BASCategoryID carry no tax code and produce no register line.
                     If .Rows(indx).Item("BASCategoryID") <> 0 Then
@@ -1061,11 +1061,11 @@ Public Class clsThaiTax_Detail
                             .GLPeriodID = typPromptPayment.GLPeriodID
                             .TaxCategory = eThaiTaxCategory.eInvoice
                             .TaxCodeID = typTaxCode.ID
-                            .GrossAmount = CDbl(dtsPromptPaymentLine.Rows(indx).Item("Amount"))
-                            .TaxAmount = CDbl(dtsPromptPaymentLine.Rows(indx).Item("GSTAmount"))
+                            .GrossAmount = CDbl(dtPromptPaymentLine.Rows(indx).Item("Amount"))
+                            .TaxAmount = CDbl(dtPromptPaymentLine.Rows(indx).Item("GSTAmount"))
                             ' Amount includes tax, so net is Amount minus GSTAmount. For example,
                             ' 1070 and 70 give 1000.
-                            .NetAmount = CDbl(dtsPromptPaymentLine.Rows(indx).Item("Amount") - dtsPromptPaymentLine.Rows(indx).Item("GSTAmount"))
+                            .NetAmount = CDbl(dtPromptPaymentLine.Rows(indx).Item("Amount") - dtPromptPaymentLine.Rows(indx).Item("GSTAmount"))
                             .Percentage = typTaxCode.NumField1
                             .DocTypeID = _lDocRefTypeID_PromptPayment
                             .DocID = typPromptPayment.ID
@@ -1074,8 +1074,8 @@ Public Class clsThaiTax_Detail
                             ' RefID is 0 and the reference and description stand in for code and
                             ' name.
                             .RefID = 0
-                            .RefCode = dtsPromptPaymentLine.Rows(indx).Item("Reference").ToString
-                            .RefName = dtsPromptPaymentLine.Rows(indx).Item("Description").ToString
+                            .RefCode = dtPromptPaymentLine.Rows(indx).Item("Reference").ToString
+                            .RefName = dtPromptPaymentLine.Rows(indx).Item("Description").ToString
                             .TaxIDCode = typPromptPayment.TaxID ' 20130604 TaxIDCode field created here is to capture the Prompt Payment's Payee ID
                             .CompBranch = typPromptPayment.CompBranch
                             .TxnDate = Now
