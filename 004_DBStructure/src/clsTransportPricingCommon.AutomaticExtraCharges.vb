@@ -452,22 +452,22 @@ Partial Public Class clsTransportPricingCommon
                     prcCode.AssignToPricingSearch(typSearch)
                     prcCode.SetPricingTableSearchSetting()
 
-                    Dim intSearchResult As TrueFalseErrorType = prcCode.SearchPricingValues(typSearch, True, False, False)
+                    Dim eSearchResult As TrueFalseErrorType = prcCode.SearchPricingValues(typSearch, True, False, False)
 
 
                     ' Only a plain False result is retried. An error result goes straight to the
                     ' failure branch.
-                    If intSearchResult = TrueFalseErrorType.False Then
+                    If eSearchResult = TrueFalseErrorType.False Then
                         'No match found, look at the pricing table for a charge
 
                         'Item below was added to address pricing issue - 28/06/2021
 
                         'Bucket Search, Backup Search, & Line Search:
-                        intSearchResult = RetrySearchIfConsignmentLineBased(typConnection, typSearch, prcCode, typConsignment)
+                        eSearchResult = RetrySearchIfConsignmentLineBased(typConnection, typSearch, prcCode, typConsignment)
 
                     End If
 
-                    If intSearchResult = TrueFalseErrorType.True Then 'Search via code
+                    If eSearchResult = TrueFalseErrorType.True Then 'Search via code
 
                         If prcCode.eInternalPricingEnum = enumInternalPricingCode.PER_KILOMETERS_EXT_CHARGE_4500 Then
 
