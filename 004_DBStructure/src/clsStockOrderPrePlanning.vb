@@ -267,7 +267,7 @@ Public Class clsStockOrderPrePlanning
     ''' </summary>
     Public Shared Function GetStockOrderPrePlanningLines(ByVal lStockOrderID As Long, ByVal typConnection As IConnectionVars) As DataView
 
-        Dim dsView As DataView = Nothing
+        Dim dtvPrePlanningLines As DataView = Nothing
 
         Try
 
@@ -296,7 +296,7 @@ Public Class clsStockOrderPrePlanning
 
                     gcmlFunction.SetDefault(dtsData, "")
                     gcmlFunction.MakeDefault(dtsData, "")
-                    dsView = New DataView(dtsData.Tables(0))
+                    dtvPrePlanningLines = New DataView(dtsData.Tables(0))
 
             End Select
 
@@ -305,7 +305,7 @@ Public Class clsStockOrderPrePlanning
             typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
 
         End Try
-        Return dsView
+        Return dtvPrePlanningLines
     End Function
 
     ''' <summary>
