@@ -689,7 +689,7 @@ Public Class clsTelephone
 					Else
 						cmbComboBox.Items.Add(.TelephoneNo)
 					End If
-					If .IsDefault = 1 Then
+					If .IsDefault = YesNoType.Yes Then
 						cmbComboBox.Text = .TelephoneNo
 					End If
 				End With
@@ -722,7 +722,7 @@ Public Class clsTelephone
 					Else
 						cmbComboBox.Items.Add(.TelephoneNo)
 					End If
-					If .IsDefault = 1 Then
+					If .IsDefault = YesNoType.Yes Then
 						cmbComboBox.Text = .TelephoneNo
 					End If
 				End With
