@@ -233,7 +233,7 @@ Partial Public Class clsTMS_Manifest
             End If
 
             ' Set any child manifests arrived if this is a header
-            If bSuccess AndAlso typManifest.IsParent = 1 Then
+            If bSuccess AndAlso typManifest.IsParent = YesNoType.Yes Then
                 ' Child manifests get only their StatusID set, through ParentID. Their audit
                 ' entries and fleet rows are not touched here.
                 sSql = $"UPDATE TMS_Manifest SET StatusID = {clsParamVar.GetID(typConnection, "MANIFEST_STATUS", 2, LANTAVIA.Enums.ReturnTypes.NumField1, False)} WHERE ParentID = {lManifestID}"
