@@ -531,9 +531,9 @@ Public Class clsTMSPOP
                         If typTMS_POP.TransportPackageID = 0 OrElse blnFirstLineAction = True Then
                             ' Manifest type 5 records PickupPerformed and type 7 records
                             ' BackloadPickupPerformed. Every other type records DeliveryPerformed.
-                            If typManifestLine.ManifestType = 5 Then
+                            If typManifestLine.ManifestType = e_ManifestType.PickupEmptyContainer Then
                                 bSuccess = clsTMS_Manifest.SetManifestLineTo(typTMSPopCNItemLine.ManifestLineID, e_TrackingStatus.PickupPerformed, typTrackingParams, typTMSPopCNItemLine._FreightTypeID, typConnection, False, 0)
-                            ElseIf typManifestLine.ManifestType = 7 Then
+                            ElseIf typManifestLine.ManifestType = e_ManifestType.CollectEmptyContainer Then
                                 bSuccess = clsTMS_Manifest.SetManifestLineTo(typTMSPopCNItemLine.ManifestLineID, e_TrackingStatus.BackloadPickupPerformed, typTrackingParams, typTMSPopCNItemLine._FreightTypeID, typConnection, False, 0)
                             Else
                                 bSuccess = clsTMS_Manifest.SetManifestLineTo(typTMSPopCNItemLine.ManifestLineID, e_TrackingStatus.DeliveryPerformed, typTrackingParams, typTMSPopCNItemLine._FreightTypeID, typConnection, False, 0)
