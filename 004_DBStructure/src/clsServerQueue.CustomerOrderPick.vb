@@ -156,7 +156,7 @@ Partial Public Class clsServerQueue
                         If Decimal.Compare(gcmlFunction.GetValue(drwItem("QtyPicked").ToString, enumRoundOff.QuantityField), 0) > 0 Then
                             drwItem("PickedFlag") = "1"
                         End If
-                        If Decimal.Compare(gcmlFunction.GetValue(drwItem("PickedFlag").ToString, enumRoundOff.QuantityField), 1) = 0 And typServerQueue.ActionEnum = 1 Then
+                        If Decimal.Compare(gcmlFunction.GetValue(drwItem("PickedFlag").ToString, enumRoundOff.QuantityField), 1) = 0 And typServerQueue.ActionEnum = eServerQueueAction.PickDespatch Then
                             drwItem("QtyShipped") = drwItem("QtyPicked")
                         End If
                         ' A flag of -1 is stored as 0.
