@@ -208,7 +208,7 @@ Public Class clsTransportCosting_GeneralFreight
                             enumCalculationMethod = typPricingVariables_PieceRate.GetFeedBackEnum(enumPricingTableType.CalculationMethod)
                             ' 0 means the matched rate carries no calculation method, so it is
                             ' treated as Cost.
-                            If enumCalculationMethod = 0 Then
+                            If enumCalculationMethod = ePricingCalculationMethod.NONE Then
                                 enumCalculationMethod = ePricingCalculationMethod.Cost
                             End If
                             bCalcChargeableCommodityDetail = (enumCalculationMethod = ePricingCalculationMethod.QtyRate)
@@ -271,7 +271,7 @@ Public Class clsTransportCosting_GeneralFreight
                             If typPricingVariables_PieceRate.SearchPricingValues(typSearchSubcontractorCost) = TrueFalseErrorType.Found Then
                                 CalculateCarrierCost = TrueFalseErrorType.Found
                                 enumCalculationMethod = typPricingVariables_PieceRate.GetFeedBackEnum(enumPricingTableType.CalculationMethod)
-                                If enumCalculationMethod = 0 Then enumCalculationMethod = ePricingCalculationMethod.Cost
+                                If enumCalculationMethod = ePricingCalculationMethod.NONE Then enumCalculationMethod = ePricingCalculationMethod.Cost
                                 If enumCalculationMethod = ePricingCalculationMethod.QtyRate Then
                                     ' QtyRate and TotalItemWeightBreak rates are looked up again
                                     ' with the line weight as quantity. The result of this second
@@ -470,7 +470,7 @@ Public Class clsTransportCosting_GeneralFreight
 
                             enumCalculationMethod = typPricingVariables_Contractor.GetFeedBackEnum(enumPricingTableType.CalculationMethod)
 
-                            If enumCalculationMethod = 0 Then
+                            If enumCalculationMethod = ePricingCalculationMethod.NONE Then
                                 enumCalculationMethod = ePricingCalculationMethod.Cost
                             End If
 
@@ -512,7 +512,7 @@ Public Class clsTransportCosting_GeneralFreight
                         If typPricingVariables_Contractor.SearchPricingValues(typSearchContractorZones) = TrueFalseErrorType.Found Then
                             CalculateOnforwardingCost = TrueFalseErrorType.Found
                             enumCalculationMethod = typPricingVariables_Contractor.GetFeedBackEnum(enumPricingTableType.CalculationMethod)
-                            If enumCalculationMethod = 0 Then
+                            If enumCalculationMethod = ePricingCalculationMethod.NONE Then
                                 enumCalculationMethod = ePricingCalculationMethod.Cost
                             End If
                             If enumCalculationMethod = ePricingCalculationMethod.QtyRate Then
@@ -753,7 +753,7 @@ Public Class clsTransportCosting_GeneralFreight
                 enumCalculationMEthod = typPricingVariables_Contractor.GetFeedBackEnum(enumPricingTableType.CalculationMethod)
 
                 ' Set up costing result on carriage cost
-                If enumCalculationMEthod = 0 Then
+                If enumCalculationMEthod = ePricingCalculationMethod.NONE Then
                     enumCalculationMEthod = ePricingCalculationMethod.Cost
                 End If
 
