@@ -52,29 +52,29 @@ Partial Public Class clsTransportPricingCommon
             ' found".
             sDecribeOverallPricingMethod = "Not found"
             If typDebtor.ConsignmentPricingMethod <= 0 Then
-                eOverallMethod = 0
+                eOverallMethod = enumConOverallPricingMethod.Undefined
             Else
                 eOverallMethod = clsParamVar.GetEnum(typConnection, "CON_OVERALL_PRICING_METHOD", typDebtor.ConsignmentPricingMethod, ReturnTypes.NumField1, False)
             End If
-            If eOverallMethod = 0 Then
+            If eOverallMethod = enumConOverallPricingMethod.Undefined Then
                 eOverallMethod = clsParamVar.GetEnum(typConnection, "CON_OVERALL_PRICING_METHOD", clsClientPreferences.GetClientPrefDefaultID("DEFAULT_PRICING_METHOD", typConnection), ReturnTypes.NumField1, False)
                 ' NotFound is mapped to 0 so that the fixed default below still applies.
                 If eOverallMethod = enumConOverallPricingMethod.NotFound Then
-                    eOverallMethod = 0
+                    eOverallMethod = enumConOverallPricingMethod.Undefined
                 End If
             End If
-            If eOverallMethod = 0 Then
+            If eOverallMethod = enumConOverallPricingMethod.Undefined Then
                 eOverallMethod = enumConOverallPricingMethod.BREAK_DOWN_EACH_LINE
             End If
             sDecribeOverallPricingMethod = clsParamVar.GetValue(typConnection, "CON_OVERALL_PRICING_METHOD", ReturnTypes.NumField1, eOverallMethod, ReturnTypes.Description, False, False)
 
             ' A missing or non-positive debtor setting falls back to ENTER_WEIGHT_BASIC_CHARGE.
             If typDebtor.WeightBasicChargeMethod <= 0 Then
-                eBasicChargeMethod = 0
+                eBasicChargeMethod = enumWeightBasicChargeMethod.Undefined
             Else
                 eBasicChargeMethod = CInt(Val(clsParamVar.GetEnum(typConnection, "WEIGHT_BASIC_CHARGE_METHOD", typDebtor.WeightBasicChargeMethod, ReturnTypes.NumField1, False)))
             End If
-            If eBasicChargeMethod = 0 Then
+            If eBasicChargeMethod = enumWeightBasicChargeMethod.Undefined Then
                 eBasicChargeMethod = enumWeightBasicChargeMethod.ENTER_WEIGHT_BASIC_CHARGE
             End If
         Catch ex As Exception
