@@ -20,7 +20,7 @@ Public Class clsSalesOrderPrice
       Dim enumPriceField As eSalesPriceField
       ' A zero setting falls back to price field value 1.
       If lSalesOrderPriceField = 0 Then
-        enumPriceField = 1
+        enumPriceField = eSalesPriceField.OrderDate
       Else
         enumPriceField = clsSalesPriceFieldVar.GetEnumValue(lSalesOrderPriceField, typConnection)
       End If
