@@ -750,9 +750,9 @@ Public Class clsTelephone
 			' The mailing type code is turned into its parameter ID, which is what the
 			' ExportMailingTypeID column holds.
 			Dim lExportMailTypeId As Long = typConnection.prmParameters.GetParamID("EXPORT_MAILING_TYPE", SearchParam_Types.Search_By_Code, iExportMailTypeID)
-			Dim intListFaxTypeId As New List(Of cls_Telephone)
-			Dim intTypeIDs As New List(Of Integer)
-			Dim clsTelephone As cls_Telephone
+			Dim lstTelephones As New List(Of cls_Telephone)
+			Dim lstTypeIDs As New List(Of Integer)
+			Dim typTelephone As cls_Telephone
 			Dim dtsTypes As DataSet
 			If bIsFax Then
 				dtsTypes = typConnection.prmParameters.GetParamDataset("TELEPHONE_TYPE", True, False, "FlagField1 = " & 1)
@@ -760,11 +760,11 @@ Public Class clsTelephone
 				dtsTypes = typConnection.prmParameters.GetParamDataset("TELEPHONE_TYPE", True, False, "FlagField1 = " & 0)
 			End If
 			For Each drwRow As DataRow In dtsTypes.Tables(0).Rows
-				intTypeIDs.Add(drwRow("ID"))
+				lstTypeIDs.Add(drwRow("ID"))
 			Next
 			' Keeps only numbers of the requested reference type whose type has FlagField1 = 1
 			' for fax, or 0 otherwise.
-			intListFaxTypeId = clsTelephoneNumbers.Where(Function(value) value.ReferenceType = iReferenceType And intTypeIDs.Any(Function(id) id = value.TelephoneTypeID)).ToList
+			lstTelephones = clsTelephoneNumbers.Where(Function(value) value.ReferenceType = iReferenceType And lstTypeIDs.Any(Function(id) id = value.TelephoneTypeID)).ToList
 			' Same order of choice as GetDefaultTelephoneFax: the first comms details row for
 			' this mailing type whose fax or telephone type has a number wins. Otherwise the
 			' default number is used.
@@ -773,25 +773,25 @@ Public Class clsTelephone
 				For Each RowItem As DataRow In dtsCreditorCommsDetails.Tables(0).Rows
 					If RowItem("ExportMailingTypeID") = lExportMailTypeId Then
 						If bIsFax Then
-							clsTelephone = intListFaxTypeId.Find(Function(value) value.TelephoneTypeID = RowItem("FaxTypeID"))
+							typTelephone = lstTelephones.Find(Function(value) value.TelephoneTypeID = RowItem("FaxTypeID"))
 						Else
-							clsTelephone = intListFaxTypeId.Find(Function(value) value.TelephoneTypeID = RowItem("TelephoneTypeID"))
+							typTelephone = lstTelephones.Find(Function(value) value.TelephoneTypeID = RowItem("TelephoneTypeID"))
 						End If
-						If Not clsTelephone Is Nothing Then			' If Not telephone code found then go to next record in list
-							clsCommonFunctions.PopulateList(cmbComboBox, intListFaxTypeId, "TelephoneAndDesc", "TelephoneAndDesc", typConnection)
-							cmbComboBox.SelectedItem = clsTelephone
+						If Not typTelephone Is Nothing Then			' If Not telephone code found then go to next record in list
+							clsCommonFunctions.PopulateList(cmbComboBox, lstTelephones, "TelephoneAndDesc", "TelephoneAndDesc", typConnection)
+							cmbComboBox.SelectedItem = typTelephone
 							Return cmbComboBox
 						End If
 					End If
 				Next
 			End If
-			If intListFaxTypeId.Count > 0 Then
-				clsCommonFunctions.PopulateList(cmbComboBox, intListFaxTypeId, "TelephoneAndDesc", "TelephoneAndDesc", typConnection)
-				clsTelephone = intListFaxTypeId.Find(Function(value) value.IsDefault = 1 And value.ReferenceType = iReferenceType)
-				If clsTelephone Is Nothing Then
+			If lstTelephones.Count > 0 Then
+				clsCommonFunctions.PopulateList(cmbComboBox, lstTelephones, "TelephoneAndDesc", "TelephoneAndDesc", typConnection)
+				typTelephone = lstTelephones.Find(Function(value) value.IsDefault = 1 And value.ReferenceType = iReferenceType)
+				If typTelephone Is Nothing Then
 					cmbComboBox.Text = ""
 				Else
-					cmbComboBox.SelectedItem = clsTelephone
+					cmbComboBox.SelectedItem = typTelephone
 				End If
 			Else
 				cmbComboBox.Items.Clear()
@@ -815,8 +815,8 @@ Public Class clsTelephone
 				Return clsTelephone
 			End If
 			Dim lExportMailTypeId As Long = typConnection.prmParameters.GetParamID("EXPORT_MAILING_TYPE", SearchParam_Types.Search_By_Code, iExportMailTypeID)
-			Dim intListFaxTypeId As New List(Of cls_Telephone)
-			Dim intTypeIDs As New List(Of Integer)
+			Dim lstTelephones As New List(Of cls_Telephone)
+			Dim lstTypeIDs As New List(Of Integer)
 			Dim clsFoundTelephone As cls_Telephone
 			Dim dtsTypes As DataSet
 			If bIsFax Then
@@ -825,11 +825,11 @@ Public Class clsTelephone
 				dtsTypes = typConnection.prmParameters.GetParamDataset("TELEPHONE_TYPE", True, False, "FlagField1 = " & 0)
 			End If
 			For Each drwRow As DataRow In dtsTypes.Tables(0).Rows
-				intTypeIDs.Add(drwRow("ID"))
+				lstTypeIDs.Add(drwRow("ID"))
 			Next
 			' Only numbers of the requested kind stay in the list, so the Find calls below
 			' cannot return a number of the other kind.
-			intListFaxTypeId = clsTelephoneNumbers.Where(Function(value) value.ReferenceType = iReferenceType And intTypeIDs.Any(Function(id) id = value.TelephoneTypeID)).ToList
+			lstTelephones = clsTelephoneNumbers.Where(Function(value) value.ReferenceType = iReferenceType And lstTypeIDs.Any(Function(id) id = value.TelephoneTypeID)).ToList
 			If iReferenceType = 7 Then  ' ReferenceType.CreditorsComms 
 				' 2 -  Get list of referenced telephones (or faxes) for creditor office(i.e. Creditor Comms Details)
 				Dim dtsCreditorCommsDetails As DataSet = clsCreditorCommsDetails.GetCreditorCommsDetails_Dataset(lTypeID, typConnection)
@@ -841,9 +841,9 @@ Public Class clsTelephone
 				For Each RowItem As DataRow In dtsCreditorCommsDetails.Tables(0).Rows
 					If RowItem("ExportMailingTypeID") = lExportMailTypeId Then
 						If bIsFax Then
-							clsFoundTelephone = intListFaxTypeId.Find(Function(value) value.TelephoneTypeID = RowItem("FaxTypeID"))
+							clsFoundTelephone = lstTelephones.Find(Function(value) value.TelephoneTypeID = RowItem("FaxTypeID"))
 						Else
-							clsFoundTelephone = intListFaxTypeId.Find(Function(value) value.TelephoneTypeID = RowItem("TelephoneTypeID"))
+							clsFoundTelephone = lstTelephones.Find(Function(value) value.TelephoneTypeID = RowItem("TelephoneTypeID"))
 						End If
 						If Not clsFoundTelephone Is Nothing Then			' If Not telephone code found then go to next record in list
 							Return clsFoundTelephone
@@ -852,8 +852,8 @@ Public Class clsTelephone
 				Next
 			End If
 			' 4 - OK and if all else fails then use the default fax(or telephone)
-			If intListFaxTypeId.Count > 0 Then
-				clsFoundTelephone = intListFaxTypeId.Find(Function(value) value.IsDefault = 1 And value.ReferenceType = iReferenceType)
+			If lstTelephones.Count > 0 Then
+				clsFoundTelephone = lstTelephones.Find(Function(value) value.IsDefault = 1 And value.ReferenceType = iReferenceType)
 				If Not clsFoundTelephone Is Nothing Then
 					Return clsFoundTelephone
 				End If
