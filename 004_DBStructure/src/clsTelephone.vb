@@ -787,7 +787,7 @@ Public Class clsTelephone
 			End If
 			If lstTelephones.Count > 0 Then
 				clsCommonFunctions.PopulateList(cmbComboBox, lstTelephones, "TelephoneAndDesc", "TelephoneAndDesc", typConnection)
-				typTelephone = lstTelephones.Find(Function(value) value.IsDefault = 1 And value.ReferenceType = iReferenceType)
+				typTelephone = lstTelephones.Find(Function(value) value.IsDefault = YesNoType.Yes And value.ReferenceType = iReferenceType)
 				If typTelephone Is Nothing Then
 					cmbComboBox.Text = ""
 				Else
@@ -853,7 +853,7 @@ Public Class clsTelephone
 			End If
 			' 4 - OK and if all else fails then use the default fax(or telephone)
 			If lstTelephones.Count > 0 Then
-				clsFoundTelephone = lstTelephones.Find(Function(value) value.IsDefault = 1 And value.ReferenceType = iReferenceType)
+				clsFoundTelephone = lstTelephones.Find(Function(value) value.IsDefault = YesNoType.Yes And value.ReferenceType = iReferenceType)
 				If Not clsFoundTelephone Is Nothing Then
 					Return clsFoundTelephone
 				End If
