@@ -768,7 +768,7 @@ Public Class clsTelephone
 			' Same order of choice as GetDefaultTelephoneFax: the first comms details row for
 			' this mailing type whose fax or telephone type has a number wins. Otherwise the
 			' default number is used.
-			If iReferenceType = 7 Then
+			If iReferenceType = ReferenceType.CREDITOR Then
 				Dim dtsCreditorCommsDetails As DataSet = clsCreditorCommsDetails.GetCreditorCommsDetails_Dataset(lTypID, typConnection)
 				For Each RowItem As DataRow In dtsCreditorCommsDetails.Tables(0).Rows
 					If RowItem("ExportMailingTypeID") = lExportMailTypeId Then
@@ -830,7 +830,7 @@ Public Class clsTelephone
 			' Only numbers of the requested kind stay in the list, so the Find calls below
 			' cannot return a number of the other kind.
 			lstTelephones = clsTelephoneNumbers.Where(Function(value) value.ReferenceType = iReferenceType And lstTypeIDs.Any(Function(id) id = value.TelephoneTypeID)).ToList
-			If iReferenceType = 7 Then  ' ReferenceType.CreditorsComms 
+			If iReferenceType = ReferenceType.CREDITOR Then
 				' 2 -  Get list of referenced telephones (or faxes) for creditor office(i.e. Creditor Comms Details)
 				Dim dtsCreditorCommsDetails As DataSet = clsCreditorCommsDetails.GetCreditorCommsDetails_Dataset(lTypeID, typConnection)
 				' Go through until I get a match on the export mail type
