@@ -807,12 +807,12 @@ Public Class clsTelephone
 	''' cls_Telephone comes back, so callers must check its fields.
 	''' </summary>
 	Public Shared Function GetDefaultTelephoneFax(iReferenceType As Integer, lTypeID As Long, iExportMailTypeID As Integer, bIsFax As Boolean, typConnection As IConnectionVars) As cls_Telephone
-		Dim clsTelephone As New cls_Telephone
+		Dim typTelephone As New cls_Telephone
 		Try
 			' 1 - Get list of default fax (or telephone) for reference type
 			Dim clsTelephoneNumbers() As cls_Telephone = Populate_Telephone(typConnection, CType(iReferenceType, ReferenceType), lTypeID)
 			If clsTelephoneNumbers Is Nothing Then
-				Return clsTelephone
+				Return typTelephone
 			End If
 			Dim lExportMailTypeId As Long = typConnection.prmParameters.GetParamID("EXPORT_MAILING_TYPE", SearchParam_Types.Search_By_Code, iExportMailTypeID)
 			Dim lstTelephones As New List(Of cls_Telephone)
@@ -861,7 +861,7 @@ Public Class clsTelephone
 		Catch exError As Exception
 			typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, exError)
 		End Try
-		Return clsTelephone
+		Return typTelephone
 	End Function
 
 End Class
