@@ -16,7 +16,7 @@ Public Class clsTillRegisterFloat
 
 	Public Shared Function Populate_TillRegisterFloatList(ByVal dtsDataset As DataSet, ByVal typConnection As IConnectionVars, Optional ByVal iRow As Integer = 0) As List(Of cls_TillRegisterFloat)
 		Dim cTillRegisterFloats As New List(Of cls_TillRegisterFloat)
-		Dim der As DataRow
+		Dim drRow As DataRow
 		Dim typTillRegisterFloat As cls_TillRegisterFloat
 
 		Try
@@ -26,26 +26,26 @@ Public Class clsTillRegisterFloat
 			' list is also empty.
 			Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
 				Case TrueFalseErrorType.False
-					For Each der In dtsDataset.Tables(0).Rows
+					For Each drRow In dtsDataset.Tables(0).Rows
 						typTillRegisterFloat = New cls_TillRegisterFloat
 						' Only LastUpdated is checked for DBNull. A null in any other column
 						' makes the conversion throw, and the catch then returns the rows
 						' added before it.
-						typTillRegisterFloat.ID = CLng(der("ID"))
-						typTillRegisterFloat.TillRegisterID = CLng(der("TillRegisterID"))
-						typTillRegisterFloat.PaymentMethodID = CLng(der("PaymentMethodID"))
-						typTillRegisterFloat.DenominationID = CLng(der("DenominationID"))
+						typTillRegisterFloat.ID = CLng(drRow("ID"))
+						typTillRegisterFloat.TillRegisterID = CLng(drRow("TillRegisterID"))
+						typTillRegisterFloat.PaymentMethodID = CLng(drRow("PaymentMethodID"))
+						typTillRegisterFloat.DenominationID = CLng(drRow("DenominationID"))
 						' The column holds the enum's numeric value, which is what CStr writes
 						' in the insert and update statements.
-						typTillRegisterFloat.IsClosingBalance = CType(der("IsClosingBalance"), YesNoType)
-						typTillRegisterFloat.Quantity = CLng(der("Quantity"))
-						If Not IsDBNull(der("LastUpdated")) Then typTillRegisterFloat.LastUpdated = CDate(der("LastUpdated"))
-						typTillRegisterFloat.UpdatedBy = CLng(der("UpdatedBy"))
-						typTillRegisterFloat.ApprovedBy = CLng(der("ApprovedBy"))
-						typTillRegisterFloat.Amount = CDec(der("Amount"))
-						typTillRegisterFloat.Reference = CStr(der("Reference"))
+						typTillRegisterFloat.IsClosingBalance = CType(drRow("IsClosingBalance"), YesNoType)
+						typTillRegisterFloat.Quantity = CLng(drRow("Quantity"))
+						If Not IsDBNull(drRow("LastUpdated")) Then typTillRegisterFloat.LastUpdated = CDate(drRow("LastUpdated"))
+						typTillRegisterFloat.UpdatedBy = CLng(drRow("UpdatedBy"))
+						typTillRegisterFloat.ApprovedBy = CLng(drRow("ApprovedBy"))
+						typTillRegisterFloat.Amount = CDec(drRow("Amount"))
+						typTillRegisterFloat.Reference = CStr(drRow("Reference"))
 						cTillRegisterFloats.Add(typTillRegisterFloat)
-						der = Nothing
+						drRow = Nothing
 					Next
 				Case TrueFalseErrorType.Error
 					typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
