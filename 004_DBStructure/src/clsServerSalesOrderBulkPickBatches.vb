@@ -17,15 +17,15 @@ Public Class clsServerSalesOrderBulkPickBatches
     ''' </summary>
     Public Shared Function Populate_ServerSalesOrderBulkPickBatchesList(ByVal dtsDataset As System.Data.DataSet, ByVal typConnection As IConnectionVars) As List(Of cls_ServerSalesOrderBulkPickBatches)
         Dim lstServerSalesOrderBulkPickBatchesList As New List(Of cls_ServerSalesOrderBulkPickBatches)
-        Dim ProductStatus As TrueFalseErrorType
+        Dim enmIsEmpty As TrueFalseErrorType
         Try
             'Check if the dataset is empty
-            ProductStatus = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
+            enmIsEmpty = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
 
             'Check for errors in the dataset operation
-            If ProductStatus <> TrueFalseErrorType.ErrorOccurred Then
+            If enmIsEmpty <> TrueFalseErrorType.ErrorOccurred Then
                 'Only read the rows if the dataset is not empty
-                If ProductStatus = TrueFalseErrorType.[False] Then
+                If enmIsEmpty = TrueFalseErrorType.[False] Then
                     For Each dtrRow As System.Data.DataRow In dtsDataset.Tables(0).Rows
                         Dim typServerSalesOrderBulkPickBatches As New cls_ServerSalesOrderBulkPickBatches
                         typServerSalesOrderBulkPickBatches.ID = dtrRow.Item("ID")
