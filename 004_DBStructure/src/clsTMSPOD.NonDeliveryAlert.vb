@@ -8,7 +8,7 @@ Partial Public Class clsTMSPOD
             Dim strMailBody As String = ""
             Dim strSQL As String = ""
             Dim dsData As DataSet
-            Dim returnType As TrueFalseErrorType
+            Dim enmIsEmpty As TrueFalseErrorType
             Dim lEmailTypeID As Long
             Dim strDefaultEmailAddress As String
             Dim strFromEmailAddress As String
@@ -112,9 +112,9 @@ Partial Public Class clsTMSPOD
             strSQL = strSQL & " order by tms_manifest.fromdepotid, tms_manifest.id"
 
             dsData = typConnection.dbcConnector.GetDataSet(strSQL)
-            returnType = typConnection.dbcConnector.DatasetIsEmpty(dsData)
+            enmIsEmpty = typConnection.dbcConnector.DatasetIsEmpty(dsData)
 
-            Select Case returnType
+            Select Case enmIsEmpty
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 Case TrueFalseErrorType.False
