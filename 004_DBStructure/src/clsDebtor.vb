@@ -64,9 +64,9 @@ Public Class clsDebtor
             ' -1 means the query failed, 0 means rows came back, and 1 means no match, which
             ' leaves the empty debtor in place.
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dstDebtor)
-                Case -1
+                Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
-                Case 0
+                Case TrueFalseErrorType.False
                     typDebtor = Populate_Debtor(dstDebtor, typConnection, , bGetLogo)
                     Dim objDefaultValueVar As clsDefaultValueVar
                     objDefaultValueVar = New clsDefaultValueVar(typConnection, "Debtor")
@@ -115,9 +115,9 @@ Public Class clsDebtor
             dstDebtor = typConnection.dbcConnector.GetDataSet(sSQL)
 
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dstDebtor)
-                Case -1
+                Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
-                Case 0
+                Case TrueFalseErrorType.False
                     sABN = dstDebtor.Tables(0).Rows(0).Item("ABN")
             End Select
         Catch ex As System.Exception
@@ -156,13 +156,13 @@ Public Class clsDebtor
             dstDebtor = typConnection.dbcConnector.GetDataSet(sSQL)
 
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dstDebtor)
-                Case -1
+                Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                     Return False
                 ' 0 means at least one other debtor already has this code.
-                Case 0
+                Case TrueFalseErrorType.False
                     Return True
-                Case 1
+                Case TrueFalseErrorType.True
                     Return False
             End Select
         Catch ex As System.Exception
@@ -2016,12 +2016,12 @@ Public Class clsDebtor
 
             ' A missing debtor, a NULL Logo and a query error all return Nothing.
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dstLogo)
-                Case -1
+                Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                     Return Nothing
-                Case 1
+                Case TrueFalseErrorType.True
                     Return Nothing
-                Case 0
+                Case TrueFalseErrorType.False
                     If Not IsDBNull(dstLogo.Tables(0).Rows(0).Item("Logo")) Then
                         imgLogo = clsImages.BytesToImage(CType(dstLogo.Tables(0).Rows(0).Item("Logo"), Byte()), typConnection)
                     End If

@@ -529,7 +529,7 @@ Public Class clsDebtorCommsDetails
 			' A blank line is appended when DatasetIsEmpty returns 1 or when the last row already
 			' has a mailing type. This keeps exactly one empty line at the bottom for new entries,
 			' and repeated calls do not stack blank rows.
-			If typConnection.dbcConnector.DatasetIsEmpty(dtsDelivery) = 1 OrElse dtsDelivery.Tables(0).Rows(dtsDelivery.Tables(0).Rows.Count - 1).Item("ExportMailingType").ToString <> "" Then
+			If typConnection.dbcConnector.DatasetIsEmpty(dtsDelivery) = TrueFalseErrorType.True OrElse dtsDelivery.Tables(0).Rows(dtsDelivery.Tables(0).Rows.Count - 1).Item("ExportMailingType").ToString <> "" Then
 				drwNewRow = dtsDelivery.Tables(0).NewRow
 				dtsDelivery.Tables(0).Rows.Add(drwNewRow)
 			End If
@@ -678,7 +678,7 @@ Public Class clsDebtorCommsDetails
 
 			' When DatasetIsEmpty returns -1, an empty dataset with the same columns and types as
 			' the SELECT is built instead. This lets the grid still bind to "Table".
-			If typConnection.dbcConnector.DatasetIsEmpty(dtsDataset) = -1 Then
+			If typConnection.dbcConnector.DatasetIsEmpty(dtsDataset) = TrueFalseErrorType.Error Then
 				dtsDataset = InitialiseDataset(typConnection)
 			End If
 

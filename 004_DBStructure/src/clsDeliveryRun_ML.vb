@@ -125,12 +125,12 @@ Public Class clsDeliveryRun_ML
          strSQL = GetSQL_DeliveryRun_ML(" WHERE [DeliveryRunID] = " & lDeliveryRunID & " AND [LanguageID] = " & iLanguageID, typConnection)
          Dim dts As DataSet = typConnection.dbcConnector.GetDataSet(strSQL)
          Select Case typConnection.dbcConnector.DatasetIsEmpty(dts)
-            Case -1
+            Case TrueFalseErrorType.Error
                typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                IsExist_DeliveryRun_ML = False
-            Case 0
+            Case TrueFalseErrorType.False
                IsExist_DeliveryRun_ML = True
-            Case 1
+            Case TrueFalseErrorType.True
                IsExist_DeliveryRun_ML = False
          End Select
       Catch ex As Exception

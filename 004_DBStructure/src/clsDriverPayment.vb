@@ -98,7 +98,7 @@ Public Class clsDriverPayment
 
                 ' The object stays at its defaults here as well; the error reported is the
                 ' exception stored on the connector.
-                Case -1 ' Error
+                Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
 
             End Select

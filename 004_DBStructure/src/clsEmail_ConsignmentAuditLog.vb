@@ -43,9 +43,9 @@ Public Class clsEmail_ConsignmentAuditLog
             ' -1 is a database error. 0 means a row was found. For any other result, or after an
             ' error, lScanLogID stays 0 and processing carries on to the scan log lookup.
             Select Case eError
-                Case -1
+                Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
-                Case 0
+                Case TrueFalseErrorType.False
                     lScanLogID = ds.Tables(0).Rows(0).Item("ID")
             End Select
 

@@ -17,9 +17,9 @@ Public Class clsFMS_ReplacementDetail
             ' Only 0 fills the entity, and only from row lRow. Any other result returns a new,
             ' unpopulated entity.
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
-                Case -1
+                Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodInfo.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
-                Case 0
+                Case TrueFalseErrorType.False
                     With dtsDataset.Tables(0).Rows(lRow)
                         ' These columns are assigned without a DBNull check. A null here throws,
                         ' and the partly filled entity is still returned after the error is

@@ -22,8 +22,8 @@ Public Class clsFormulaContainer
             enmEmptyCheck = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
             ' -1 means the check itself failed, and the connector's last error is reported. 0
             ' fills the entity. Any other value returns it unfilled.
-            If enmEmptyCheck <> -1 Then
-                If enmEmptyCheck = 0 Then
+            If enmEmptyCheck <> TrueFalseErrorType.Error Then
+                If enmEmptyCheck = TrueFalseErrorType.False Then
 
                     With dtsDataset.Tables(0).Rows(CInt(lRow))
 
@@ -269,7 +269,7 @@ Public Class clsFormulaContainer
 
             enmEmptyCheck = typConnection.dbcConnector.DatasetIsEmpty(GetFormulaContainers)
 
-            If enmEmptyCheck = -1 Then
+            If enmEmptyCheck = TrueFalseErrorType.Error Then
 
                 typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
 

@@ -188,12 +188,12 @@ Public Class clsGridInfo_ML
             ' Here 0 means the dataset holds rows, so the row exists; 1 means it is empty, and -1
             ' is a query error, which is reported and counts as not existing.
             Select Case iReturn
-                Case -1
+                Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                     Return False
-                Case 0
+                Case TrueFalseErrorType.False
                     Return True
-                Case 1
+                Case TrueFalseErrorType.True
                     Return False
                 Case Else
             End Select

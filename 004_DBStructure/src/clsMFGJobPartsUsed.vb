@@ -355,7 +355,7 @@ Public Class clsMFGJobPartsUsed
                     'check in entire Job if there are no parts picked at all
                     sSQL = "SELECT isnull(COUNT(ID),0) FROM MFG_JobPartsUsed WHERE JobID = " & typMfgJob.ID & " AND  PickedQty <> 0"
                     dtsObj = _dbcConnector.GetDataSet(sSQL)
-                    If _dbcConnector.DatasetIsEmpty(dtsObj) = 0 Then
+                    If _dbcConnector.DatasetIsEmpty(dtsObj) = TrueFalseErrorType.False Then
                         If dtsObj.Tables(0).Rows(0)(0) = 0 Then
                             typMfgJob._bSkipWIPBin = True
                         End If

@@ -360,12 +360,12 @@ Public Class clsMFG_ProductionLineGroup
             ' Only 0 goes on to read rows. -1 is reported through the handler, and 1 returns
             ' False without a message.
             Select Case chlHandler.DatabaseObject.DatasetIsEmpty(dtsDataSet)
-                Case -1
+                Case TrueFalseErrorType.Error
                     chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, chlHandler.DatabaseObject.GetErrorException, MsgBoxStyle.Critical)
                     Return False
-                Case 1
+                Case TrueFalseErrorType.True
                     Return False
-                Case 0
+                Case TrueFalseErrorType.False
                     ' A Code search can match several rows. More than one is treated as not
                     ' found and the ByRef values stay unchanged.
                     If dtsDataSet.Tables(0).Rows.Count > 1 Then

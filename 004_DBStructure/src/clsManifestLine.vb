@@ -19,11 +19,11 @@ Public Class clsManifestLine
             ' DatasetIsEmpty returns -1 for an error and 0 when rows exist. Any other result
             ' leaves the list empty.
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
-                Case -1
+                Case TrueFalseErrorType.Error
                     'An Error Occurred in the Function - the error message is passed back and the calling object will handle it (raise it/report it), depending on if it wants to pass back to the interface or report locally
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, vbCritical)
 
-                Case 0
+                Case TrueFalseErrorType.False
                     For lRow = 0 To dtsDataset.Tables(0).Rows.Count - 1
                         typTMS_ManifestLine = New cls_TMS_ManifestLine
 
@@ -75,10 +75,10 @@ Public Class clsManifestLine
         Try
 
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
-                Case -1
+                Case TrueFalseErrorType.Error
                     'An Error Occurred in the Function - the error message is passed back and the calling object will handle it (raise it/report it), depending on if it wants to pass back to the interface or report locally
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, vbCritical)
-                Case 0
+                Case TrueFalseErrorType.False
                     typTMS_ManifestLine.ID = dtsDataset.Tables(0).Rows(lRow).Item("ID")
                     typTMS_ManifestLine.ManifestID = dtsDataset.Tables(0).Rows(lRow).Item("ManifestID")
                     typTMS_ManifestLine.ConsignmentID = dtsDataset.Tables(0).Rows(lRow).Item("ConsignmentID")
@@ -762,17 +762,17 @@ Public Class clsManifestLine
             sSQL = "SELECT TOP 1 ID, ManifestID FROM TMS_ManifestLine WHERE ConsignmentID = " & lConsignmentID
             Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
-                Case -1
+                Case TrueFalseErrorType.Error
                     'Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, vbCritical)
                     Return True
-                Case 0
+                Case TrueFalseErrorType.False
                     ' Column 1 is ManifestID from the SELECT list. TOP 1 has no ORDER BY, so when
                     ' the consignment sits on several manifests this query does not fix which
                     ' ManifestID comes back.
                     lManifestID = dtsDataset.Tables(0).Rows(0)(1)
                     Return True
-                Case 1
+                Case TrueFalseErrorType.True
                     Return False
             End Select
         Catch ex As Exception
@@ -801,13 +801,13 @@ Public Class clsManifestLine
 
             Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
-                Case -1
+                Case TrueFalseErrorType.Error
                     'Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, vbCritical)
                     Return True
-                Case 0
+                Case TrueFalseErrorType.False
                     Return True
-                Case 1
+                Case TrueFalseErrorType.True
                     Return False
             End Select
         Catch ex As Exception
@@ -829,7 +829,7 @@ Public Class clsManifestLine
 
             Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
-                Case 0
+                Case TrueFalseErrorType.False
                     'This is a horrible fudge but needs do to, empty manifest condition indicates that the order position should be set to 0
                     If IsDBNull(dtsDataset.Tables(0).Rows(0).Item("OrderPosition")) Then
                         Return 0
@@ -865,11 +865,11 @@ Public Class clsManifestLine
                 Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
 
                 'Catch problem with no lines for this Manifest
-                If typConnection.dbcConnector.DatasetIsEmpty(dtsDataset) = -1 Then
+                If typConnection.dbcConnector.DatasetIsEmpty(dtsDataset) = TrueFalseErrorType.Error Then
                     'Error
                     Return True
                 End If
-                If typConnection.dbcConnector.DatasetIsEmpty(dtsDataset) = 1 Then
+                If typConnection.dbcConnector.DatasetIsEmpty(dtsDataset) = TrueFalseErrorType.True Then
                     Return True
                 End If
 
@@ -924,13 +924,13 @@ Public Class clsManifestLine
             End If
             Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
-                Case -1
+                Case TrueFalseErrorType.Error
                     'Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, vbCritical)
                     Return False
-                Case 0
+                Case TrueFalseErrorType.False
                     Return True
-                Case 1
+                Case TrueFalseErrorType.True
                     Return False
             End Select
         Catch ex As Exception

@@ -396,12 +396,12 @@ Public Class clsMinSalesOrder
       Dim dst As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
       Select Case typConnection.dbcConnector.DatasetIsEmpty(dst)
         ' A query error is reported and returns False.
-        Case -1
+        Case TrueFalseErrorType.Error
           typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
           Return False
-        Case 0
+        Case TrueFalseErrorType.False
           Return True
-        Case 1
+        Case TrueFalseErrorType.True
           Return False
       End Select
     Catch ex As Exception
