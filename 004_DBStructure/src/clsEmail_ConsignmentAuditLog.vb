@@ -89,18 +89,18 @@ Public Class clsEmail_ConsignmentAuditLog
             Dim impStream As New IO.MemoryStream
             Dim sMimeType As String = "application/pdf"
             Dim sTargetFile As String = "ConsignmentAuditLog.pdf"
-            Dim sCSVFlag As Boolean
+            Dim bCSVFlag As Boolean
 
 
             ' The EXPORT_MAILING_TYPE flag switches the attachment from the PDF form to a CSV
             ' export.
-            sCSVFlag = clsParamVar.GetFlag(typConnection,
+            bCSVFlag = clsParamVar.GetFlag(typConnection,
                                             "EXPORT_MAILING_TYPE",
                                             LANTAVIA.Enums.ReturnTypes.NumField1,
                                             LANTAVIA.Enums.EnumEmailAndExportType.eConsignmentAuditLog_NonUse,
                                             ReturnTypes.FlagField1)
 
-            If sCSVFlag = True Then
+            If bCSVFlag = True Then
                 sMimeType = "text/csv"
                 sTargetFile = "ConsignmentAuditLog.csv"
             End If
@@ -113,7 +113,7 @@ Public Class clsEmail_ConsignmentAuditLog
             End If
 
 
-            If sCSVFlag = True Then
+            If bCSVFlag = True Then
                 Dim sSpecialParams As String = ""
                 ' The parameter value is passed to BuildExportDocument as its special parameters.
                 sSpecialParams = clsParamVar.GetValue(typConnection,
