@@ -14,7 +14,7 @@ Partial Public Class clsImport
 
 #Region "Direct Value Processing"
     Private Function ProcessDirectParsing(ByVal drRow As DataRow, ByVal typFieldMap As TemplateMap, ByRef typValidationVars As ValidationVars)
-        Dim sTestParse As Date
+        Dim dtTestParse As Date
         Dim bParseIt As Boolean
 
         Try
@@ -80,8 +80,8 @@ Partial Public Class clsImport
                         Case enumDataType.eDate
                             ' Only day-first formats are accepted: one- or two-digit day and
                             ' month, slash or dash, and a two- or four-digit year.
-                            If ParseDate(drRow(typFieldMap.InColumnName).ToString, sTestParse, {"d/M/yyyy", "d-M-yyyy", "d-M-yy", "d/M/yy"}) Then
-                                drRow(typFieldMap.ColumnType.WorkingFieldName) = sTestParse
+                            If ParseDate(drRow(typFieldMap.InColumnName).ToString, dtTestParse, {"d/M/yyyy", "d-M-yyyy", "d-M-yy", "d/M/yy"}) Then
+                                drRow(typFieldMap.ColumnType.WorkingFieldName) = dtTestParse
                             Else
                                 If typFieldMap.AlwaysRequired Then
                                     Dim bProcessAnyway As Boolean = False
