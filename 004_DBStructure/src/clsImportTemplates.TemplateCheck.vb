@@ -131,8 +131,8 @@ Partial Public Class clsImport
             End If
             Dim bUsePdaWarehousingShortDesc As Boolean = False
             ' The setting is read as a number through Val, so a non-numeric value becomes 0.
-            Dim sShortDescPDA As Double = Val(New clsDefaultValueVar(_typConnection, "PDA_WAREHOUSING").GetValue("USE_SHORT_DESCRIPTION", EnumReturnValue.Value))
-            If sShortDescPDA = clsYesNoVar.Yes(_typConnection) Then
+            Dim dShortDescPDA As Double = Val(New clsDefaultValueVar(_typConnection, "PDA_WAREHOUSING").GetValue("USE_SHORT_DESCRIPTION", EnumReturnValue.Value))
+            If dShortDescPDA = clsYesNoVar.Yes(_typConnection) Then
                 bUsePdaWarehousingShortDesc = True
             End If
 
