@@ -17,7 +17,7 @@ Public Class clsInvoiceRunTypeVar
 
     Public Shared Function GetValue(ByVal eStatus As eInvoiceRunType, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars) As Long
 
-        Dim sResult As Long
+        Dim lResult As Long
         Try
             ' Loads on first use. A failed load leaves the field Nothing, so the next call
             ' tries again.
@@ -31,12 +31,12 @@ Public Class clsInvoiceRunTypeVar
 
             ' No match returns 0. If several rows match, the first row in the view's order
             ' wins.
-            If _dtvView.Count > 0 Then sResult = CLng(_dtvView.Item(0).Item("ID"))
+            If _dtvView.Count > 0 Then lResult = CLng(_dtvView.Item(0).Item("ID"))
 
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
         End Try
-        Return sResult
+        Return lResult
     End Function
 
     ''' <summary>
