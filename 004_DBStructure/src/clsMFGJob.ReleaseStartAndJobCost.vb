@@ -124,8 +124,8 @@ Partial Public Class clsMFGJob
    ''' </summary>
    Private Function CalculateBudgets(ByVal typRouting As cls_MFG_RoutingDetail, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars) As cls_MFG_RoutingDetail
       Try
-         Dim sBudgetHours As Decimal = 0
-         Dim sBudgetAmount As Decimal
+         Dim decBudgetHours As Decimal = 0
+         Dim decBudgetAmount As Decimal
          Dim totalCalcHours As Decimal
          Dim bBatchMin As Boolean
          Dim decQty As Decimal
@@ -163,12 +163,12 @@ Partial Public Class clsMFGJob
             ' 25% overhead makes it 75.
             OperationBudgetAmount += OperationBudgetAmount * (decOvhhd / 100)
             OperationBudgetAmount = gcmlFunction.RoundNumber(OperationBudgetAmount, -1)
-            sBudgetAmount += OperationBudgetAmount
+            decBudgetAmount += OperationBudgetAmount
             OperationBudgetHour = totalCalcHours
-            sBudgetHours += OperationBudgetHour
+            decBudgetHours += OperationBudgetHour
          Next
-         typRouting.BudgetHours = sBudgetHours
-         typRouting.BudgetAmount = sBudgetAmount
+         typRouting.BudgetHours = decBudgetHours
+         typRouting.BudgetAmount = decBudgetAmount
       Catch ex As Exception
          _chlHandler.Err_Handler(MethodInfo.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
       End Try
