@@ -148,7 +148,7 @@ Partial Public Class clsMFGJob
           Return False
         End If
 
-        Dim lJobMaterial As Decimal = lInputSOH(lProdID)
+        Dim decJobMaterial As Decimal = lInputSOH(lProdID)
         If typMFG_Job._OutstandingPartsView IsNot Nothing Then
           ' This changes the filter on the job's shared view, and the filter stays set after the
           ' method returns.
@@ -159,9 +159,9 @@ Partial Public Class clsMFGJob
               ' Stock already picked but not yet used is taken off the commitment. For example, 10
               ' needed with 6 picked and 2 used gives 10 - 4 = 6. If picked minus used is more
               ' than the need, the result is held at 0.
-              lJobMaterial -= (drv.Item("PickedQty") - drv.Item("UsedQty"))
-              If lJobMaterial < 0 Then
-                lJobMaterial = 0
+              decJobMaterial -= (drv.Item("PickedQty") - drv.Item("UsedQty"))
+              If decJobMaterial < 0 Then
+                decJobMaterial = 0
               End If
             End If
             drv = Nothing
@@ -170,16 +170,16 @@ Partial Public Class clsMFGJob
 
         ' No update is sent for a zero amount. A warehouse row added above for this part is still
         ' kept.
-        If lJobMaterial = 0 Then
+        If decJobMaterial = 0 Then
           Continue For
         End If
 
         strSQL = " UPDATE WMS_ProdWH "
 
         If bIsForecast = True Then
-          strSQL += "   SET FcstMFGCommittedQty = FcstMFGCommittedQty + " & lJobMaterial
+          strSQL += "   SET FcstMFGCommittedQty = FcstMFGCommittedQty + " & decJobMaterial
         Else
-          strSQL += "   SET MFGCommittedQty = MFGCommittedQty + " & lJobMaterial
+          strSQL += "   SET MFGCommittedQty = MFGCommittedQty + " & decJobMaterial
         End If
 
         strSQL += " WHERE ID = " & lRowPos
