@@ -34,7 +34,7 @@ Partial Public Class clsMFGJob
             'STOCK TRANSACTION FROM COMPLETING THE JOB
             '************
             Dim mTrans As New List(Of cls_WMS_StockTransaction)
-            Dim lTotalQty As Decimal
+            Dim decTotalQty As Decimal
 
             Dim hshProdWH As New Hashtable
             Dim hshBin As New Hashtable
@@ -75,7 +75,7 @@ Partial Public Class clsMFGJob
                     'write a transaction for every completion line
 
                     'Quantity completed so far
-                    lTotalQty = lTotalQty + typMFGJob.CompletionLines(intCount).Quantity
+                    decTotalQty = decTotalQty + typMFGJob.CompletionLines(intCount).Quantity
 
                     ' Count taken before Add is the index of the new transaction.
                     intMoveno = mTrans.Count
