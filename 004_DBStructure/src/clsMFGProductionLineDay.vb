@@ -292,13 +292,13 @@ Public Class clsMFGProductionLineDay
             Dim dteDayDate As Date
             Dim typUnAvail As cls_UnavailableDates = New cls_UnavailableDates
             Dim iDefaultDailyQty As Integer
-            Dim sDefaultDailyStages As Integer
+            Dim iDefaultDailyStages As Integer
             Dim sWhere As String
 
             ' Missing days start from the calendar defaults, and stored days may change them
             ' at 294 and 299.
             iDefaultDailyQty = typCalendar.DefaultDailyQty
-            sDefaultDailyStages = typCalendar.DefaultDailyStages
+            iDefaultDailyStages = typCalendar.DefaultDailyStages
             sWhere = " WHERE [ProductionLineYearID] = " & typCalendar.ProductionLineYearID
             ' A positive lFromYearID replaces the calendar's own year filter. A different
             ' positive lToYearID is OR'd in, and an equal one is ignored.
@@ -343,7 +343,7 @@ Public Class clsMFGProductionLineDay
                     End If
                     If typCalendar.DefaultDailyStages = 0 Then
                         If dtvTemp(lDayIndexStartDate).Item("DefaultDailyStages") > 0 Then
-                            sDefaultDailyStages = CInt(dtvTemp(lDayIndexStartDate).Item("DefaultDailyStages"))
+                            iDefaultDailyStages = CInt(dtvTemp(lDayIndexStartDate).Item("DefaultDailyStages"))
                         End If
                     End If
                 Else
@@ -357,7 +357,7 @@ Public Class clsMFGProductionLineDay
                     rowTemp.Item("ProductionLineYearID") = typCalendar.ProductionLineYearID
                     rowTemp.Item("UnAvailableStatusID") = 0
                     rowTemp.Item("DefaultDailyQty") = iDefaultDailyQty
-                    rowTemp.Item("DefaultDailyStages") = sDefaultDailyStages
+                    rowTemp.Item("DefaultDailyStages") = iDefaultDailyStages
                     rowTemp.Item("Active") = 1
                     ' Looks for the highest RevisionNumber row for this date on the same
                     ' production line under any year record. Only its status and quantity are
