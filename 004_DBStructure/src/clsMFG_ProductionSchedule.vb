@@ -354,7 +354,7 @@ Public Class clsMFG_ProductionSchedule
             Dim typSchedule As cls_MFG_ProductionSchedule
             Dim iRowIndex As Integer = 0
             Dim iDayRow As Integer = -1
-            Dim iVariantName As String = ""
+            Dim sVariantName As String = ""
             Dim iOnLineSequence As Integer = 0
             Dim iAssemblyOrder As Integer = 0
             Dim lVariantLine As Long = 0
@@ -450,7 +450,7 @@ Public Class clsMFG_ProductionSchedule
                 'reset
                 iDayRow = -1
                 iRowIndex = 0
-                iVariantName = ""
+                sVariantName = ""
 
                 lVariantLine = 0
                 iOnLineSequence = -1
@@ -518,15 +518,15 @@ Public Class clsMFG_ProductionSchedule
                                         Generate_ProductionSchedule = GetSchedule_VIN(typSchedule, typConnection, True)
                                         If Generate_ProductionSchedule = False Then Exit For
 
-                                        .RunNumber = iVariantName
+                                        .RunNumber = sVariantName
                                         lVariantLineThis = Val(dtbCycleVariant.Rows(iRowIndex)("ProductLineCycleLineID"))
                                         ' A new run number starts whenever the cycle line changes.
                                         ' It also starts at the first unit of each production
                                         ' line, because the run name is reset before the day loop.
                                         ' AssemblyOrder then restarts at 1.
-                                        If lVariantLine <> lVariantLineThis Or iVariantName.Trim = "" Then
+                                        If lVariantLine <> lVariantLineThis Or sVariantName.Trim = "" Then
                                             GetSchedule_RunNumber(typSchedule, typConnection)
-                                            iVariantName = typSchedule.RunNumber
+                                            sVariantName = typSchedule.RunNumber
                                             iAssemblyOrder = 0
                                             lVariantLine = lVariantLineThis
                                         End If
