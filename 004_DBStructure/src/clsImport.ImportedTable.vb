@@ -348,7 +348,7 @@ Partial Public Class clsImport
     Private Sub SetFormatConditionsAndLegend(gdvImportedData As XtraDBGridView)
 
         Dim fcCondition As DevExpress.XtraGrid.StyleFormatCondition
-        Dim bFontStyle As System.Drawing.Font
+        Dim fntRowFont As System.Drawing.Font
 
         Try
 
@@ -358,7 +358,7 @@ Partial Public Class clsImport
             'and this is to highlight to user if there are errors at all...
 
             fcCondition = New DevExpress.XtraGrid.StyleFormatCondition(DevExpress.XtraGrid.FormatConditionEnum.Expression)
-            bFontStyle = gdvImportedData.PaintAppearance.Row.Font
+            fntRowFont = gdvImportedData.PaintAppearance.Row.Font
 
             'Clear out the legend and the format conditions
             gdvImportedData.FormatConditions.Clear()
