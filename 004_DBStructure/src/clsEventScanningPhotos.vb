@@ -48,11 +48,11 @@ Public Class clsEventScanningPhotos
     Public Shared Function Populate_EventScanningPhotos(ByVal dtsDataset As DataSet, ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars) As List(Of cls_EventScanningPhotos)
         Populate_EventScanningPhotos = New List(Of cls_EventScanningPhotos)
 
-        Dim bEmpty As TrueFalseErrorType
+        Dim tfeEmpty As TrueFalseErrorType
 
         Try
-            bEmpty = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
-            Select Case bEmpty
+            tfeEmpty = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
+            Select Case tfeEmpty
                 Case TrueFalseErrorType.True
                 Case TrueFalseErrorType.False
                     For Each drwrow As DataRow In dtsDataset.Tables(0).Rows
