@@ -313,8 +313,8 @@ Public Class clsEventSetupTemplate
             ' lExceptID keeps the record being edited from counting as a clash with its own name.
             ' With the default of 0 every row is checked.
             Dim strSQLStatement As String = GetSQL_EventSetupTemplate(typConnection, " WHERE [TemplateName] = " & typConnection.dbcConnector.Str2SQL(sTemplateName) & " AND [ID] <> " & lExceptID)
-            Dim brnds As DataSet = typConnection.dbcConnector.GetDataSet(strSQLStatement)
-            Select Case typConnection.dbcConnector.DatasetIsEmpty(brnds)
+            Dim dtsTemp As DataSet = typConnection.dbcConnector.GetDataSet(strSQLStatement)
+            Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsTemp)
                 Case TrueFalseErrorType.ErrorOccurred
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                     ' A failed query reports the error and answers "not taken".
