@@ -18,12 +18,12 @@ Public Class clsMFG_ProductionLineGroup
     ''' </summary>
     Public Shared Function Populate_MFG_ProductionLineGroupList(ByVal dtsDataset As DataSet, ByVal typConnection As IConnectionVars, Optional ByVal iRow As Integer = 0) As List(Of cls_MFG_ProductionLineGroup)
         Populate_MFG_ProductionLineGroupList = New List(Of cls_MFG_ProductionLineGroup)
-        Dim teTEST As TrueFalseErrorType
+        Dim tfeEmpty As TrueFalseErrorType
         Try
             ' Err is reported through the handler, and False means the dataset has rows. Any
             ' other result leaves the list empty.
-            teTEST = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
-            Select Case teTEST
+            tfeEmpty = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
+            Select Case tfeEmpty
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 Case TrueFalseErrorType.False
