@@ -23,8 +23,8 @@ Public Class clsExportClass
             Dim fstFileStream As System.IO.Stream
             ' Removes a bracketed one-digit counter such as "(2)" from the suggested name. The
             ' next pattern removes two-digit ones such as "(12)". Three digits are left in place.
-            Dim radBracket As RegularExpressions.Regex = New RegularExpressions.Regex("(\(\d\))", RegularExpressions.RegexOptions.ExplicitCapture)
-            Dim duoBracket As RegularExpressions.Regex = New RegularExpressions.Regex("(\(\d\d\))", RegularExpressions.RegexOptions.ExplicitCapture)
+            Dim oBracketRegexOne As RegularExpressions.Regex = New RegularExpressions.Regex("(\(\d\))", RegularExpressions.RegexOptions.ExplicitCapture)
+            Dim oBracketRegexTwo As RegularExpressions.Regex = New RegularExpressions.Regex("(\(\d\d\))", RegularExpressions.RegexOptions.ExplicitCapture)
 
             If dgrGrid.TableStyles.Count = 0 Then
                 System.Windows.Forms.MessageBox.Show("Export only supported on grid using the DataGridTableStyles.")
@@ -36,8 +36,8 @@ Public Class clsExportClass
                 Return
             End If
 
-            frmFileName = radBracket.Replace(frmFileName, "")
-            frmFileName = duoBracket.Replace(frmFileName, "")
+            frmFileName = oBracketRegexOne.Replace(frmFileName, "")
+            frmFileName = oBracketRegexTwo.Replace(frmFileName, "")
 
             ' These characters are not allowed in Windows file names, so they are dropped from the
             ' suggestion.
