@@ -161,10 +161,10 @@ Public Class clsInvoiceAttachment
             If sFilePathAndName <> "" Then
 
                 'Remove numbered brackets such as (1) or (12)
-                Dim oBraketRegexOne As New Regex("(\(\d\))", RegexOptions.ExplicitCapture)
+                Dim oBracketRegexOne As New Regex("(\(\d\))", RegexOptions.ExplicitCapture)
                 ' Only one- or two-digit bracketed numbers are removed, so "(123)" stays.
                 Dim oBracketRegexTwo As New Regex("(\(\d\d\))", RegexOptions.ExplicitCapture)
-                sFilePathAndName = oBraketRegexOne.Replace(sFilePathAndName, "")
+                sFilePathAndName = oBracketRegexOne.Replace(sFilePathAndName, "")
                 sFilePathAndName = oBracketRegexTwo.Replace(sFilePathAndName, "")
 
                 sFilePathAndName = Replace(sFilePathAndName, "?", "")
