@@ -63,11 +63,11 @@ Partial Public Class clsImport
             ' This text goes only to debug output. The messages the user sees are built again in
             ' CheckTemplateWithMessage.
             sMsg = ""
-            For Each jj As TemplateMap In lstMissingMaps
-                If jj.AlwaysRequired = True Then
-                    sMsg = sMsg & String.Format("Required Template entry missing for [{0}] '{1}'", jj.InColumnName, jj.Description) & vbNewLine
+            For Each tmMissingMap As TemplateMap In lstMissingMaps
+                If tmMissingMap.AlwaysRequired = True Then
+                    sMsg = sMsg & String.Format("Required Template entry missing for [{0}] '{1}'", tmMissingMap.InColumnName, tmMissingMap.Description) & vbNewLine
                 Else
-                    sMsg = sMsg & String.Format("Optional Template entry missing for [{0}] '{1}'", jj.InColumnName, jj.Description) & vbNewLine
+                    sMsg = sMsg & String.Format("Optional Template entry missing for [{0}] '{1}'", tmMissingMap.InColumnName, tmMissingMap.Description) & vbNewLine
                 End If
             Next
             If sMsg <> "" Then
