@@ -20,13 +20,13 @@ Public Class clsImportTemplate
         Try
             ' DatasetIsEmpty answers the question "is it empty", so Is_False is the case where
             ' rows are present.
-            Dim iTest As TrueFalseErrorType = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
+            Dim tfeEmpty As TrueFalseErrorType = typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
 
-            If iTest = TrueFalseErrorType.Error_Occured Then
+            If tfeEmpty = TrueFalseErrorType.Error_Occured Then
                 typConnection.chlHandler.Err_Handler(Reflection.MethodBase.GetCurrentMethod.Name, _
                                                      typConnection.dbcConnector.GetErrorException, _
                                                      MsgBoxStyle.Critical)
-            ElseIf iTest = TrueFalseErrorType.Is_False Then
+            ElseIf tfeEmpty = TrueFalseErrorType.Is_False Then
                 ' Columns are read by name, so the column order in the SELECT does not matter
                 ' here.
                 For Each dtrRow As DataRow In dtsDataset.Tables(0).Rows
