@@ -179,15 +179,15 @@ Public Class clsGridInfo_ML
         Try
             Dim sSql As String = ""
             Dim oDataSet As System.Data.DataSet
-            Dim iReturn As LANTAVIA.Enums.TrueFalseErrorType
+            Dim tfeReturn As LANTAVIA.Enums.TrueFalseErrorType
 
             sSql = GetSQL_GridInfo_ML(typConnection, " WHERE [GridInfoID] = " & lGridInfoID & " AND [LanguageID] = " & iLanguageID)
             oDataSet = typConnection.dbcConnector.GetDataSet(sSql)
-            iReturn = typConnection.dbcConnector.DatasetIsEmpty(oDataSet)
+            tfeReturn = typConnection.dbcConnector.DatasetIsEmpty(oDataSet)
 
             ' Here 0 means the dataset holds rows, so the row exists; 1 means it is empty, and -1
             ' is a query error, which is reported and counts as not existing.
-            Select Case iReturn
+            Select Case tfeReturn
                 Case TrueFalseErrorType.Error
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                     Return False
