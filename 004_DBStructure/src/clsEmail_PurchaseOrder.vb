@@ -32,11 +32,11 @@ Public Class clsEmail_PurchaseOrder
             typPurchaseOrder = clsPurchaseOrder.GetPurchaseOrder(typEmailLogLine.RefID, typConnection, False)
             typCreditor = clsCreditor.GetCreditor(typPurchaseOrder.SupplierID, typConnection, True)
             Select Case iEmailLogLinesTypeID
-                Case 5
+                Case EnumEmailLogDetailRunType.PurchaseOrder
                     ' Unlike the other document types, the template lookup passes the order's
                     ' EnteredByID.
                     typEmailTemplate = clsEmailTemplate.GetEmailTemplate(LANTAVIA.Enums.EnumEmailAndExportType.PurchaseOrder, typPurchaseOrder.ID, typConnection, False, typPurchaseOrder.EnteredByID)
-                Case 10
+                Case EnumEmailLogDetailRunType.PurchaseForecast
                     typEmailTemplate = clsEmailTemplate.GetEmailTemplate(LANTAVIA.Enums.EnumEmailAndExportType.PurchaseForeignOrder, typPurchaseOrder.ID, typConnection, False, typPurchaseOrder.EnteredByID)
             End Select
 
