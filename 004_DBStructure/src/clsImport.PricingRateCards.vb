@@ -95,7 +95,7 @@ Partial Public Class clsImport
             Dim ctr As Int32 = 0
             sSQLRun = ""
             For Each ph In lstPricingHeaders
-                If ph.typPricingHeader._PricingCodeEnum = 1003 Then
+                If ph.typPricingHeader._PricingCodeEnum = enumInternalPricingCode.Transport_Con_DeStuff_20 Then
                     clsCommonFunctions.DebugWriteline("Tracing DESTUFF")
                 End If
                 Dim typPricing As New LANTAVIA.Entities.cls_Pricing()
