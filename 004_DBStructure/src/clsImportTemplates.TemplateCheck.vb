@@ -409,7 +409,7 @@ Partial Public Class clsImport
             Dim dtRowsWithErrors = (From x In _dtImportedData Where x.Field(Of String)(_sErrDescColumnName) <> "").ToList
             If dtRowsWithErrors.Count > 0 Then
                 'Have filters for the file type and then the filename.
-                If eOutputType = 0 Then Exit Function
+                If eOutputType = enumImportSaveErrorsFileType.Unknown Then Exit Function
                 Dim sFull As String = ""
                 Dim sImportExtension As String = ""
                 Select Case eOutputType
