@@ -558,7 +558,7 @@ Partial Public Class clsMFGJob
                 With typMFGJob.VarianceLines(lIndex)
 
                     lRowType = typMFGJob.VarianceLines(lIndex).VariationType
-                    If lRowType = 1 Or lRowType = 2 Then
+                    If lRowType = eMFGJobVariationType.Substitutions Or lRowType = eMFGJobVariationType.CompVariations Then
 
                         ' If the variance is already allocated then do not include it.
                         If .AmountAllocated <> .Quantity Then
@@ -586,7 +586,7 @@ Partial Public Class clsMFGJob
                             Else
                                 ' A type 2 line with a positive quantity also takes its full
                                 ' outstanding amount.
-                                If typMFGJob.VarianceLines(lIndex).VariationType = 2 And typMFGJob.VarianceLines(lIndex).Quantity > 0 Then
+                                If typMFGJob.VarianceLines(lIndex).VariationType = eMFGJobVariationType.CompVariations And typMFGJob.VarianceLines(lIndex).Quantity > 0 Then
                                     drowNewVarAlloc("ThisAllocation") = typMFGJob.VarianceLines(lIndex).Quantity - typMFGJob.VarianceLines(lIndex).AmountAllocated
 
                                 Else
