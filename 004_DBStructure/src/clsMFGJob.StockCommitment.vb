@@ -103,7 +103,7 @@ Partial Public Class clsMFGJob
           Select Case typVariance.VariationType
             ' Moves the unallocated quantity from ProductID to NewProductID. The original part is
             ' reduced and the replacement raised by the same amount.
-            Case 1 'decrement qty
+            Case eMFGJobVariationType.Substitutions 'decrement qty
               If lInputSOH.ContainsKey(typVariance.ProductID) = False Then
                 lInputSOH.Add(typVariance.ProductID, 0)
               End If
@@ -114,7 +114,7 @@ Partial Public Class clsMFGJob
               lInputSOH(typVariance.NewProductID) += (typVariance.Quantity - typVariance.AmountAllocated)
             ' Adds the unallocated quantity to the same part. Variance types not listed here have
             ' no effect.
-            Case 2
+            Case eMFGJobVariationType.CompVariations
               If lInputSOH.ContainsKey(typVariance.ProductID) = False Then
                 lInputSOH.Add(typVariance.ProductID, 0)
               End If
