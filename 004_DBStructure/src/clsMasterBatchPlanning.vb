@@ -534,7 +534,7 @@ Public Class clsMasterBatchPlanning
         Try
 
             If Me.ScheduleContents = 0 Then Me.ErrorsEncountered.Add("ERROR: Schedule Contents undefined" & vbNewLine) : Exit Function
-            If Me.ScheduleType = 0 Then Me.ErrorsEncountered.Add("ERROR: Schedule Type undefined" & vbNewLine) : Exit Function
+            If Me.ScheduleType = eBatchSchedulingType.Undefined Then Me.ErrorsEncountered.Add("ERROR: Schedule Type undefined" & vbNewLine) : Exit Function
 
 
             If Me.MasterBatchID = 0 Then Me.ErrorsEncountered.Add("ERROR: Master Batch ID is zero" & vbNewLine) : Exit Function
