@@ -137,7 +137,7 @@ Partial Public Class clsImport
     Private Function PrepareToCreateTemplate(ByVal typPriceCode As INewPricingCodeVariables) As Object
         Try
             Dim sValue As String = String.Empty
-            Dim SearchType As eGridContents = 0
+            Dim SearchType As eGridContents = eGridContents.Default
 
             If typPriceCode Is Nothing Then Exit Function
 
