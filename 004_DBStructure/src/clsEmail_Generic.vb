@@ -179,7 +179,7 @@ Public Class clsEmail_Generic
                 End If
                 If strFileName.ToUpper.EndsWith(".PDF") = False Then strFileName &= ".pdf"
 
-                Dim lantaviaForms As New clsLANTAVIAForms(typConnection:=typConnection, eReportItem:=CType(reportDataItemEnum, LANTAVIA.Enums.enumLANTAVIAFormsReportItem))
+                Dim lantaviaForms As New clsLANTAVIAForms(typConnection:=typConnection, eReportItem:=reportDataItemEnum)
                 lantaviaForms.Criteria(strGeneratedIdentifierLength) = typEmailLogLines.RefID
                 lantaviaForms.SetLegacyArguments({typEmailLogLines.RefID, sOutputPath & strFileName})
                 lantaviaForms.ReportDestination = LANTAVIA.Enums.enumLANTAVIAFormsOutputDestination.memoryStream
