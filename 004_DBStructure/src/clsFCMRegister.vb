@@ -260,7 +260,7 @@ Public Class clsFCMRegister
     End Function
 
 
-    Private Shared Function SaveFCMFile(ByRef stbFileContent As String,
+    Private Shared Function SaveFCMFile(ByRef sFileContent As String,
                                         ByVal sDefaultFilename As String,
                                         ByVal typConnection As LANTAVIA.Interfaces.IConnectionVars) As Boolean
         Dim bReturnValue As Boolean = False
@@ -277,7 +277,7 @@ Public Class clsFCMRegister
                 ' The second argument False overwrites any existing file instead of appending
                 ' to it.
                 Dim writer As New System.IO.StreamWriter(fdlg.FileName, False)
-                writer.Write(stbFileContent.ToString)
+                writer.Write(sFileContent.ToString)
 
                 writer.Close()
 
