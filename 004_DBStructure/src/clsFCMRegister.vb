@@ -277,7 +277,7 @@ Public Class clsFCMRegister
                 ' The second argument False overwrites any existing file instead of appending
                 ' to it.
                 Dim writer As New System.IO.StreamWriter(fdlg.FileName, False)
-                writer.Write(sFileContent.ToString)
+                writer.Write(sFileContent)
 
                 writer.Close()
 
