@@ -466,7 +466,7 @@ GP_EXIT:
             ' Nothing, empty and IMPORT_MAP_SAPPHIRE_FILTER return False without querying.
             ' sRefTableMenuName is not reset on this path, so the caller's value is kept.
             If sParamName Is Nothing OrElse _
-                sParamName.ToString = "" OrElse
+                sParamName = "" OrElse
                 sParamName.ToUpper = "IMPORT_MAP_SAPPHIRE_FILTER" Then
                 bSuccess = False
                 GoTo GP_EXIT
