@@ -2182,7 +2182,7 @@ Public Class clsMasterBatchPlanning
 
 
                 _dtvCurrentSchedules = typConnection.dbcConnector.GetDataView(sSQLQuery)
-                clsCommonFunctions.DebugWriteline(String.Format("Master Batch Loaded {0} Plans : {1}", _dtvCurrentSchedules.Table.Rows.Count, sSubQueryWhereClause.ToString))
+                clsCommonFunctions.DebugWriteline(String.Format("Master Batch Loaded {0} Plans : {1}", _dtvCurrentSchedules.Table.Rows.Count, sSubQueryWhereClause))
 
             End If
         Catch ex As Exception
