@@ -269,26 +269,26 @@ Partial Public Class clsMFGJob
     End Function
 
     ''' <summary>
-    ''' lTopJobID is a String converted with Val, so non-numeric text becomes 0. The function
+    ''' sTopJobID is a String converted with Val, so non-numeric text becomes 0. The function
     ''' returns 0 when no row matches or an error occurs.
     ''' </summary>
-    Public Shared Function GetParentJobID(ByVal typConnection As IConnectionVars, ByVal lTopJobID As String, ByVal lProductID As Long, ByVal lBOMID As Long) As Long
+    Public Shared Function GetParentJobID(ByVal typConnection As IConnectionVars, ByVal sTopJobID As String, ByVal lProductID As Long, ByVal lBOMID As Long) As Long
         Dim sSQL As String = ""
-        Dim dtsEmployee As DataSet
+        Dim dtsJobProcess As DataSet
         Dim lJobID As Long = 0
         Try
             sSQL = "SELECT PRC.JobID FROM MFG_JobProcess PRC "
             sSQL = sSQL & " JOIN MFG_Job JOB on JOB.ID = PRC.JobID "
-            sSQL = sSQL & " WHERE JOB.TopMostJobID = " & CLng(Val(lTopJobID))
+            sSQL = sSQL & " WHERE JOB.TopMostJobID = " & CLng(Val(sTopJobID))
             sSQL = sSQL & " AND PRC.ProductID = " & lProductID  ' processing.ProductID/selected item ID
             sSQL = sSQL & " AND PRC.OtherBOMID = " & lBOMID
             sSQL = sSQL & " ORDER BY PRC.ID DESC "
-            dtsEmployee = typConnection.dbcConnector.GetDataSet(sSQL)
-            If typConnection.dbcConnector.DatasetIsEmpty(dtsEmployee) <> TrueFalseErrorType.False Then
+            dtsJobProcess = typConnection.dbcConnector.GetDataSet(sSQL)
+            If typConnection.dbcConnector.DatasetIsEmpty(dtsJobProcess) <> TrueFalseErrorType.False Then
                 '-- no value 
             Else
                 ' The string value is implicitly converted to Long on assignment.
-                lJobID = dtsEmployee.Tables(0).Rows(0).Item("JobID").ToString()
+                lJobID = dtsJobProcess.Tables(0).Rows(0).Item("JobID").ToString()
             End If
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)
