@@ -21,22 +21,22 @@ Partial Public Class clsImport
 
 
     Private Function GetMainPricingCodeNotMatchMessage(ByVal drRow As DataRow) As String
-        Dim msNotFoundValues As String = String.Empty
+        Dim sNotFoundValues As String = String.Empty
         Try
             ' Only fields with a main pricing code priority above zero are listed, lowest priority
             ' first. Two fields give a message such as "[ColA] - 'x', or [ColB] - 'y'".
             Dim lstFiltered As List(Of IncomingField) = (_lstInFields).Where(Function(x) x.MapMatrix IsNot Nothing).Where(Function(x) x.MapMatrix.Pricing IsNot Nothing).Where(Function(x) x.MapMatrix.Pricing.MainPricingCodePriority > 0).OrderBy(Function(x) x.MapMatrix.Pricing.MainPricingCodePriority).ToList
             For Each it In lstFiltered
-                If msNotFoundValues <> "" Then
-                    msNotFoundValues &= ", or "
+                If sNotFoundValues <> "" Then
+                    sNotFoundValues &= ", or "
                 End If
-                msNotFoundValues &= "[" & it.InColumnName & "] - '" & drRow.Item(it.InColumnName).ToString & "'"
+                sNotFoundValues &= "[" & it.InColumnName & "] - '" & drRow.Item(it.InColumnName).ToString & "'"
             Next
         Catch ex As Exception
             ' On error the message built so far is still returned.
             _typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex)
         End Try
-        Return msNotFoundValues
+        Return sNotFoundValues
     End Function
 
     Private Sub PushDataIntoPCodeandPParcel(ByVal drRowOfImportData As DataRow, ByRef typPCVar As LANTAVIA.Interfaces.INewPricingCodeVariables,
