@@ -657,25 +657,25 @@ Partial Public Class clsImport
             ProgressReset(importRow - RowCount + 1)
 
             For row As Integer = RowCount To importRow
-                Dim sRowContent As New List(Of String)
+                Dim lstRowContent As New List(Of String)
                 For col As Integer = ColumnCount To importColumn
                     Dim valueObj As Object = worksheet.Cells(row, col).Value
                     ' Empty cells become empty strings, so every row keeps the same field count as
                     ' the used range width.
                     If IsDBNull(valueObj) Or valueObj Is Nothing Then
-                        sRowContent.Add(String.Empty)
+                        lstRowContent.Add(String.Empty)
                     ElseIf TypeOf valueObj Is DateTime Then
                         ' The "/" in this format is the current culture's date separator, not a
                         ' fixed slash. Day and month have no leading zeros, whatever format the
                         ' cell shows in the sheet.
-                        sRowContent.Add(String.Format("{0:d/M/yyyy}", valueObj))
+                        lstRowContent.Add(String.Format("{0:d/M/yyyy}", valueObj))
                     Else
-                        sRowContent.Add(valueObj.ToString())
+                        lstRowContent.Add(valueObj.ToString())
                     End If
                 Next
                 ' Keys start at 1 and run without gaps, as TransferToDatatable expects for the
                 ' header row.
-                ExcelContents.Add(lIndex, sRowContent.ToArray)
+                ExcelContents.Add(lIndex, lstRowContent.ToArray)
                 ' load the dictionary representation of the Excel data
                 lIndex += 1
 
