@@ -50,9 +50,9 @@ Partial Public Class clsInvoice
             Dim typInvoiceLine As cls_FMS_InvoiceLines
             Dim strSQL As String = ""
             Dim strLatestChargeNo As String = ""
-            Dim dblAdminFeeValue As Decimal
+            Dim decAdminFeeValue As Decimal
             Dim typAdminFeeType As enumValueAddCalcType
-            Dim dblSubTotalToCharge As Decimal
+            Dim decSubTotalToCharge As Decimal
             Dim lAdminFeeTypeID As Long
             Dim lAdminFeeWHID As Long = clsClientPreferences.GetClientPrefDefaultID("ADMIN_FEE_WAREHOUSE", typConnection)
             If lAdminFeeWHID = 0 Then
@@ -67,7 +67,7 @@ Partial Public Class clsInvoice
             bWillApplyAdminFee = False
             ' A debtor with no admin fee is not an error: the method returns True with
             ' bWillApplyAdminFee left False.
-            If GetDebtorWMSInvoiceAdminFee(typInvoice.CustID, typInvoice.DateField1, dblAdminFeeValue, typAdminFeeType, typConnection, lAdminFeeTypeID) = False Then
+            If GetDebtorWMSInvoiceAdminFee(typInvoice.CustID, typInvoice.DateField1, decAdminFeeValue, typAdminFeeType, typConnection, lAdminFeeTypeID) = False Then
                 Return True
             End If
             bWillApplyAdminFee = True
@@ -75,15 +75,15 @@ Partial Public Class clsInvoice
             ' still saved below.
             Select Case typAdminFeeType
                 Case enumValueAddCalcType.Standard, enumValueAddCalcType.Flat
-                    dblSubTotalToCharge = dblAdminFeeValue
+                    decSubTotalToCharge = decAdminFeeValue
                     objServiceCharge.Notes = typConnection.chlHandler.GetMLMessage("AdminFeeFlatRateMessage", typInvoice.InvoiceNo,
-                                                                                   typConnection.mlpProcessor.FormatNumber(dblSubTotalToCharge, "Currency"))
+                                                                                   typConnection.mlpProcessor.FormatNumber(decSubTotalToCharge, "Currency"))
                 Case enumValueAddCalcType.Percentage
                     ' The fee applies to the pre-tax total. For example, a value of 10 with
                     ' TotalAmount 1100 and TotalTax 100 gives 10 / 100 * 1000 = 100.
-                    dblSubTotalToCharge = (CDbl(dblAdminFeeValue) / 100) * (typInvoice.TotalAmount - typInvoice.TotalTax)
-                    objServiceCharge.Notes = typConnection.chlHandler.GetMLMessage("AdminFeePercentMessage", typConnection.mlpProcessor.FormatNumber(dblAdminFeeValue, "Percentage"),
-                                                                                   typInvoice.InvoiceNo, typConnection.mlpProcessor.FormatNumber(dblSubTotalToCharge, "Currency"))
+                    decSubTotalToCharge = (CDbl(decAdminFeeValue) / 100) * (typInvoice.TotalAmount - typInvoice.TotalTax)
+                    objServiceCharge.Notes = typConnection.chlHandler.GetMLMessage("AdminFeePercentMessage", typConnection.mlpProcessor.FormatNumber(decAdminFeeValue, "Percentage"),
+                                                                                   typInvoice.InvoiceNo, typConnection.mlpProcessor.FormatNumber(decSubTotalToCharge, "Currency"))
             End Select
 
 
@@ -95,7 +95,7 @@ Partial Public Class clsInvoice
             objServiceCharge.StatusID = clsWMS_Variables._lServChargeFinStatusID_Invoiced
             ' The subtotal is rounded before tax is worked out, so Tax is based on the rounded
             ' amount and ChargeTotal is the sum of two rounded values.
-            objServiceCharge.SubTotal = gcmlFunction.RoundNumber(dblSubTotalToCharge)
+            objServiceCharge.SubTotal = gcmlFunction.RoundNumber(decSubTotalToCharge)
             objServiceCharge.Tax = gcmlFunction.RoundNumber(objServiceCharge.SubTotal * (clsTax.GetDefaultTaxRate(typConnection) / 100))
             objServiceCharge.ChargeTotal = objServiceCharge.SubTotal + objServiceCharge.Tax
 
@@ -136,7 +136,7 @@ Partial Public Class clsInvoice
                     ' percentage there, so whichever charge is saved last overwrites the other's
                     ' values.
                     .NumField3 = objServiceCharge.ID    'Store in case its needed in future in copying admin fee applicable invoices
-                    .NumField5 = dblSubTotalToCharge    'Store in case its needed in future in copying admin fee applicable invoices
+                    .NumField5 = decSubTotalToCharge    'Store in case its needed in future in copying admin fee applicable invoices
                 End With
                 strSQL = clsInvoiceLines.GetSQL_Insert_FMS_InvoiceLines(typInvoiceLine, typConnection)
                 bResult = typConnection.dbcConnector.ExecTransaction(strSQL)
