@@ -558,18 +558,18 @@ Public Class clsDebtorTransaction
 
 		Try
 
-			Dim dtsRecordTypes As DataView
+			Dim dtvRecordTypes As DataView
 
 
 			bReturn = False
 			'Get data from Parameters table
-            dtsRecordTypes = typConnection.prmParameters.GetParamDataView("DEBTOR_TXN_RECORD_TYPE", True, False)
+            dtvRecordTypes = typConnection.prmParameters.GetParamDataView("DEBTOR_TXN_RECORD_TYPE", True, False)
 			' Sorting and binding on NumField1 gives the list the record-type values that the
 			' other queries compare DocType.NumField1 against.
-			dtsRecordTypes.Sort = "NumField1"
+			dtvRecordTypes.Sort = "NumField1"
 			'Fill lstChecklistbox with record types
 			With lstCheckListbox
-				.DataSource = dtsRecordTypes
+				.DataSource = dtvRecordTypes
 				.DisplayMember = "Description"
 				.ValueMember = "NumField1"
 			End With
