@@ -34,9 +34,9 @@ Partial Public Class clsMFGJob
             Dim bsaveWarehousedID As Boolean = True
             Dim bSavePartsUsedWarehouse As Boolean = True
 
-            Dim dtsVarCreate As DataView
-            Dim dtsExistVariance As DataView
-            Dim dtsJobsReqDM As DataView
+            Dim dtvVarCreate As DataView
+            Dim dtvExistVariance As DataView
+            Dim dtvJobsReqDM As DataView
             Dim dtsVarAlloc As DataSet
             Dim dtsAllJobs As DataSet
             Dim dtsChildJobs As New DataSet
@@ -149,15 +149,15 @@ Partial Public Class clsMFGJob
                     typMfgJob.StatusID = lCompletedStatus
                     typMfgJob.LastCompletionDate = dtmDateTime
 
-                    ' Populate dtsJobsReqDM
-                    dtsJobsReqDM = GetBOMParts(typMfgJob, decThisComplete, True)
+                    ' Populate dtvJobsReqDM
+                    dtvJobsReqDM = GetBOMParts(typMfgJob, decThisComplete, True)
 
-                    ApplyVariations(typMfgJob, dtsJobsReqDM, True, -1, Nothing)
+                    ApplyVariations(typMfgJob, dtvJobsReqDM, True, -1, Nothing)
 
                     ' AcceptChanges marks the rows from ApplyVariations as unchanged before the
                     ' filter hides zero-quantity lines.
-                    dtsJobsReqDM.Table.AcceptChanges()
-                    dtsJobsReqDM.RowFilter = "Quantity <> 0"
+                    dtvJobsReqDM.Table.AcceptChanges()
+                    dtvJobsReqDM.RowFilter = "Quantity <> 0"
 
 
                     ' Populate dtsVarAlloc
@@ -177,17 +177,17 @@ Partial Public Class clsMFGJob
                     Dim blnSaveChainInstructions As Boolean
 
 
-                    ' Populate dtsVarCreate
+                    ' Populate dtvVarCreate
                     ' Keep getting the details from the BOM because the BomPart lines are being
                     ' updated with the quantity that has been created. Then the variance will be
                     ' redone even when the job is completed.            
-                    dtsVarCreate = GetBOMParts(typMfgJob, decInitialQty, True)
+                    dtvVarCreate = GetBOMParts(typMfgJob, decInitialQty, True)
 
-                    ApplyVariations(typMfgJob, dtsVarCreate, True, -1, Nothing)
+                    ApplyVariations(typMfgJob, dtvVarCreate, True, -1, Nothing)
                     ' Section added since Variance Tab in this module is not populated with Variances.
 
-                    dtsVarCreate.Table.AcceptChanges()
-                    dtsVarCreate.RowFilter = "Quantity <> 0"
+                    dtvVarCreate.Table.AcceptChanges()
+                    dtvVarCreate.RowFilter = "Quantity <> 0"
 
                     ' On final completion of the job the decThisComplete should equal the remainder
                     ' of the production to be completed.
@@ -210,7 +210,7 @@ Partial Public Class clsMFGJob
                     blnFromFrmGovern = False
                     bSavePartsUsedWarehouse = True
 
-                    bReturn = UpdateMFG_Job(typMfgJob, bsaveWarehousedID, dtsVarAlloc, dtsVarCreate, dtsJobsReqDM, bSavePartsUsedWarehouse, blnFromFrmGovern)
+                    bReturn = UpdateMFG_Job(typMfgJob, bsaveWarehousedID, dtsVarAlloc, dtvVarCreate, dtvJobsReqDM, bSavePartsUsedWarehouse, blnFromFrmGovern)
                     If bReturn = False Then
                         strReturn = "Problem completing Job (in Update) " & typMfgJob.JobNumber
                     End If
