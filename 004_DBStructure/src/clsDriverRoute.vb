@@ -24,26 +24,26 @@ Public Class clsDriverRoute
         Dim lstConsignmentsWithoutRouteReference As List(Of cls_TMS_DriverConsignment) = lstConsignments.Where(Function(l) l.DeliveryPickup = "D" OrElse (l.DeliveryPickup = "P" And l.PickedUp = 0)).ToList
         If lstConsignmentsWithoutRouteReference.Count <= 0 Then Return New List(Of cls_TMS_DriverRoute)
 
-        Dim sSearchClause As New Text.StringBuilder
+        Dim sbSearchClause As New Text.StringBuilder
 
-        sSearchClause.Append(String.Format(" WHERE DriverID = {0}", lDriverID))
+        sbSearchClause.Append(String.Format(" WHERE DriverID = {0}", lDriverID))
         ' A ManifestID of zero or less leaves the manifest unfiltered, so rows for that driver on
         ' any manifest can match.
-        If lManifestID > 0 Then sSearchClause.Append(String.Format(" AND ManifestID = {0}", lManifestID))
+        If lManifestID > 0 Then sbSearchClause.Append(String.Format(" AND ManifestID = {0}", lManifestID))
 
-        If lstConsignmentsWithoutRouteReference.Count > 0 Then sSearchClause.Append(" AND (")
+        If lstConsignmentsWithoutRouteReference.Count > 0 Then sbSearchClause.Append(" AND (")
 
         For i As Integer = 0 To lstConsignmentsWithoutRouteReference.Count - 1
             Dim typConsignment As cls_TMS_DriverConsignment = lstConsignmentsWithoutRouteReference(i)
 
-            If i > 0 Then sSearchClause.Append(" OR ")
-            sSearchClause.Append(String.Format(" (ManifestLineID = {0} AND ConsignmentID = {1}) ", typConsignment.ManifestLineID, typConsignment.ConsignmentID))
+            If i > 0 Then sbSearchClause.Append(" OR ")
+            sbSearchClause.Append(String.Format(" (ManifestLineID = {0} AND ConsignmentID = {1}) ", typConsignment.ManifestLineID, typConsignment.ConsignmentID))
 
         Next
 
-        If lstConsignmentsWithoutRouteReference.Count > 0 Then sSearchClause.Append(") ")
+        If lstConsignmentsWithoutRouteReference.Count > 0 Then sbSearchClause.Append(") ")
 
-        Return GetDriverRoutes(sSearchClause.ToString, typConnection)
+        Return GetDriverRoutes(sbSearchClause.ToString, typConnection)
 
     End Function
 
