@@ -97,13 +97,13 @@ Public Class clsFieldValidation
 		Try
 			'While Generating Controls from DB we can't add ist 2 parameters to description
 			'This is a limitation of the project(SO THIS CODE IS INVOKED)
-			Dim sCondition As New System.Text.StringBuilder
+			Dim sbCondition As New System.Text.StringBuilder
 			' Quotes are doubled so names stay inside the literal, e.g. Cust'Form becomes
 			' Cust''Form.
-			sCondition.Append(String.Format(" Description = '{0}' ", Replace(sFrmName, "'", "''")))
-			sCondition.Append(String.Format(" AND TextField1 = '{0}' ", Replace(txtTextbox.Name, "'", "''")))
+			sbCondition.Append(String.Format(" Description = '{0}' ", Replace(sFrmName, "'", "''")))
+			sbCondition.Append(String.Format(" AND TextField1 = '{0}' ", Replace(txtTextbox.Name, "'", "''")))
 			Dim lstParamValue As New List(Of LANTAVIA.Entities.cls_Param)
-			lstParamValue = clsParamVar.GetParamList_Condition(typConnection, "FIELD_VALIDATION", sCondition.ToString)
+			lstParamValue = clsParamVar.GetParamList_Condition(typConnection, "FIELD_VALIDATION", sbCondition.ToString)
 			' With no rules, the control keeps its designer settings.
 			If lstParamValue.Count < 1 Then Exit Sub
 			For Each typParam As LANTAVIA.Entities.cls_Param In lstParamValue
@@ -163,11 +163,11 @@ Public Class clsFieldValidation
 			'While Generating Controls from DB we can't add ist 2 parameters to description
 			'This is a limitation of the project(SO THIS CODE IS INVOKED)
 
-			Dim sCondition As New System.Text.StringBuilder
-			sCondition.Append(String.Format(" Description = '{0}' ", Replace(sFrmName, "'", "''")))
-			sCondition.Append(String.Format(" AND TextField1 = '{0}' ", Replace(txtTextbox.Name, "'", "''")))
+			Dim sbCondition As New System.Text.StringBuilder
+			sbCondition.Append(String.Format(" Description = '{0}' ", Replace(sFrmName, "'", "''")))
+			sbCondition.Append(String.Format(" AND TextField1 = '{0}' ", Replace(txtTextbox.Name, "'", "''")))
 			Dim lstParamValue As New List(Of LANTAVIA.Entities.cls_Param)
-			lstParamValue = clsParamVar.GetParamList_Condition(typConnection, "FIELD_VALIDATION", sCondition.ToString)
+			lstParamValue = clsParamVar.GetParamList_Condition(typConnection, "FIELD_VALIDATION", sbCondition.ToString)
 			' A text box with no rules always passes.
 			If lstParamValue.Count < 1 Then Return True
 			For Each typParam As LANTAVIA.Entities.cls_Param In lstParamValue
