@@ -329,7 +329,7 @@ Public Class clsEmail_Invoice
     ''' <param name="eReportItem">Print Form Report Item</param>
     ''' <param name="sOutputFolder">Output Folder</param>
     ''' <param name="sFilename">Filename</param>
-    ''' <param name="strPDFContents">Output Memoryt stream [optional]</param>
+    ''' <param name="msPDFContents">Output Memoryt stream [optional]</param>
     ''' <param name="typConnection">Connection variables</param>
     ''' <param name="lPrintFormID">Print Form ID [optional] default = 0</param>
     ''' <returns>Success/Failure</returns>
@@ -340,20 +340,20 @@ Public Class clsEmail_Invoice
                                               sFilename As String,
                                               typConnection As IConnectionVars,
                                               Optional lPrintFormID As Long = 0,
-                                              Optional ByRef strPDFContents As IO.MemoryStream = Nothing) As Boolean
+                                              Optional ByRef msPDFContents As IO.MemoryStream = Nothing) As Boolean
 
         ' Any stream passed in is replaced by a new one. On return it is either positioned at 0 or
         ' Nothing.
         Dim bSuccess As Boolean = False
 
         Try
-            strPDFContents = New IO.MemoryStream
+            msPDFContents = New IO.MemoryStream
 
             Dim rep As New clsLANTAVIAForms(typConnection, eReportItem, enumLANTAVIAFormsOutputDestination.PDF_Filestream, lPrintFormID)
             rep.Criteria.Item("InvoiceID") = lInvoiceID
             rep.ReportDestination = enumLANTAVIAFormsOutputDestination.PDF_Filestream
             rep.ReportFilename = sOutputFolder & sFilename
-            rep.ReportStream = strPDFContents
+            rep.ReportStream = msPDFContents
             ' A form ID of 0 keeps the form chosen by the report item.
             If lPrintFormID > 0 Then
                 rep.PrintFormID = lPrintFormID
@@ -361,14 +361,14 @@ Public Class clsEmail_Invoice
             rep.SetLegacyArguments(lInvoiceID, sOutputFolder, sFilename)
 
             bSuccess = rep.Print
-            strPDFContents = rep.ReportStream
+            msPDFContents = rep.ReportStream
             rep.Dispose()
             ' An empty stream is returned as Nothing. That tells GetMailAttachment to attach the
             ' file at sOutputFolder & sFilename instead.
-            If strPDFContents IsNot Nothing AndAlso strPDFContents.Length = 0 Then
-                strPDFContents = Nothing
-            ElseIf strPDFContents IsNot Nothing Then
-                strPDFContents.Position = 0
+            If msPDFContents IsNot Nothing AndAlso msPDFContents.Length = 0 Then
+                msPDFContents = Nothing
+            ElseIf msPDFContents IsNot Nothing Then
+                msPDFContents.Position = 0
             End If
 
         Catch ex As Exception
