@@ -456,7 +456,7 @@ Public Class clsMELNEREX_Common
         Return False
     End Function
 
-    Public Function BuildExportMELNEREXForm(Report As DevExpress.XtraReports.UI.XtraReport, eAttachType As eEmailAttachFileType, ByRef strStream As MemoryStream) As Boolean
+    Public Function BuildExportMELNEREXForm(Report As DevExpress.XtraReports.UI.XtraReport, eAttachType As eEmailAttachFileType, ByRef msStream As MemoryStream) As Boolean
 
         Try
             'We have to force a 'createDocument' before we can export the form..
@@ -479,36 +479,36 @@ Public Class clsMELNEREX_Common
                     textOptions.QuoteStringsWithSeparators = True
                     textOptions.TextExportMode = DevExpress.XtraPrinting.TextExportMode.Text
                     textOptions.Separator = ","
-                    Report.ExportToText(strStream, textOptions)
+                    Report.ExportToText(msStream, textOptions)
 
                 Case eEmailAttachFileType.textPlain
                     Dim textOptions As New DevExpress.XtraPrinting.TextExportOptions
                     textOptions.QuoteStringsWithSeparators = True
                     textOptions.TextExportMode = DevExpress.XtraPrinting.TextExportMode.Text
                     textOptions.Separator = vbTab
-                    Report.ExportToText(strStream, textOptions)
+                    Report.ExportToText(msStream, textOptions)
 
                 Case eEmailAttachFileType.xls
-                    Report.ExportToXls(strStream, Nothing)
+                    Report.ExportToXls(msStream, Nothing)
 
                 Case eEmailAttachFileType.xlsx
-                    Report.ExportToXlsx(strStream)
+                    Report.ExportToXlsx(msStream)
 
                 Case eEmailAttachFileType.html
-                    Report.ExportToHtml(strStream)
+                    Report.ExportToHtml(msStream)
 
                 Case eEmailAttachFileType.rtf
-                    Report.ExportToRtf(strStream)
+                    Report.ExportToRtf(msStream)
 
                 Case eEmailAttachFileType.pdf
-                    Report.ExportToPdf(strStream)
+                    Report.ExportToPdf(msStream)
 
 
             End Select
 
             ' Length includes anything already in the stream. An empty stream must be passed in
             ' for this to mean the export produced data.
-            Return strStream.Length > 0
+            Return msStream.Length > 0
 
         Catch ex As Exception
             _typConnection.chlHandler.Err_Handler((System.Reflection.MethodInfo.GetCurrentMethod()).Name, ex)
@@ -517,10 +517,10 @@ Public Class clsMELNEREX_Common
     End Function
 
     ''' <summary>
-    ''' Writes the grid's main view to strStream in the chosen format. Returns False when the grid
+    ''' Writes the grid's main view to msStream in the chosen format. Returns False when the grid
     ''' is Nothing or nothing was written. The separator defaults to comma for CSV and tab for text.
     ''' </summary>
-    Public Function BuildExportXtraGrid(grdGrid As DevExpress.XtraGrid.GridControl, eAttachType As eEmailAttachFileType, ByRef strStream As MemoryStream, Optional sSeperator As String = "", Optional bIncludeHeaders As Boolean = True) As Boolean
+    Public Function BuildExportXtraGrid(grdGrid As DevExpress.XtraGrid.GridControl, eAttachType As eEmailAttachFileType, ByRef msStream As MemoryStream, Optional sSeperator As String = "", Optional bIncludeHeaders As Boolean = True) As Boolean
         'EXPORT THE RECORDS THEN ATTACH THEM TO THE FORM
         Try
             If Not grdGrid Is Nothing Then
@@ -545,13 +545,13 @@ Public Class clsMELNEREX_Common
                         If sSeperator.ToUpper = "TAB" Then
                             csvOptions.Separator = vbTab
                         End If
-                        grdGridView.ExportToCsv(strStream, csvOptions)
+                        grdGridView.ExportToCsv(msStream, csvOptions)
                         If Not bIncludeHeaders Then
                             ' StripHeaderFromMemoryStream hands back a new stream, and this ByRef
                             ' assignment replaces the caller's reference. If it fails it returns
                             ' Nothing, the Length check below then throws, and the export reports
                             ' False.
-                            strStream = StripHeaderFromMemoryStream(strStream)
+                            msStream = StripHeaderFromMemoryStream(msStream)
                         End If
                     Case eEmailAttachFileType.textPlain
                         Dim csvOptions As New DevExpress.XtraPrinting.CsvExportOptions
@@ -582,29 +582,29 @@ Public Class clsMELNEREX_Common
                             Next
                         Next
 
-                        grdGridView.ExportToCsv(strStream, csvOptions)
+                        grdGridView.ExportToCsv(msStream, csvOptions)
                         If Not bIncludeHeaders Then
-                            strStream = StripHeaderFromMemoryStream(strStream)
+                            msStream = StripHeaderFromMemoryStream(msStream)
                         End If
 
                     Case eEmailAttachFileType.xls
-                        grdGridView.ExportToXls(strStream)
+                        grdGridView.ExportToXls(msStream)
 
                     Case eEmailAttachFileType.xlsx
-                        grdGridView.ExportToXlsx(strStream)
+                        grdGridView.ExportToXlsx(msStream)
 
                     Case eEmailAttachFileType.html
-                        grdGridView.ExportToHtml(strStream)
+                        grdGridView.ExportToHtml(msStream)
 
                     Case eEmailAttachFileType.rtf
-                        grdGridView.ExportToRtf(strStream)
+                        grdGridView.ExportToRtf(msStream)
 
                     Case eEmailAttachFileType.pdf
-                        grdGridView.ExportToPdf(strStream)
+                        grdGridView.ExportToPdf(msStream)
 
                 End Select
 
-                Return strStream.Length > 0
+                Return msStream.Length > 0
             End If
 
         Catch ex As Exception
@@ -668,11 +668,11 @@ Public Class clsMELNEREX_Common
     End Function
     ''' <summary>
     ''' Runs the report's SQL, loads the rows into an in-memory grid laid out like the report, and
-    ''' exports that grid. Returns False when typReport or strStream is Nothing, the SQL is empty,
+    ''' exports that grid. Returns False when typReport or msStream is Nothing, the SQL is empty,
     ''' the query fails, or no rows come back. sContentType is set before the query runs, even if
     ''' the export later fails.
     ''' </summary>
-    Public Function BuildExportDocument(typReport As cls_MELNEREX_Report, eAttachType As eEmailAttachFileType, ByRef strStream As MemoryStream, ByRef sAttachmentName As String, ByRef sContentType As String,
+    Public Function BuildExportDocument(typReport As cls_MELNEREX_Report, eAttachType As eEmailAttachFileType, ByRef msStream As MemoryStream, ByRef sAttachmentName As String, ByRef sContentType As String,
                                         Optional sWhere As String = "", Optional sFields As String = "") As Boolean
         'Purpose : Get the attachmentfile as long as it's of the correct type AND It contains information
         'Check attachment CAN be found, and check attachment type is correct (has the right file extension; But return content type)
@@ -682,7 +682,7 @@ Public Class clsMELNEREX_Common
             Dim ds As DataSet
             Dim sFileExt As String = String.Empty
             If typReport IsNot Nothing Then
-                If strStream IsNot Nothing Then
+                If msStream IsNot Nothing Then
                     If sFields <> "" Then
                         'this code is very redundant - but additional performance benefit for big exports where we only need some fields
                         sSQL = "SELECT " & sFields & " FROM ("
@@ -843,7 +843,7 @@ Public Class clsMELNEREX_Common
                     ' The report's text separator and header setting are passed through. Headers
                     ' are dropped only for CSV and text, and only when
                     ' ExportTXTFileIncludesHeaders is not Yes.
-                    BuildExportDocument = BuildExportXtraGrid(grdResult, eAttachType, strStream, typReport.ExportTXTFieldSeperator, typReport.ExportTXTFileIncludesHeaders = LANTAVIA.Enums.YesNoType.Yes)
+                    BuildExportDocument = BuildExportXtraGrid(grdResult, eAttachType, msStream, typReport.ExportTXTFieldSeperator, typReport.ExportTXTFileIncludesHeaders = LANTAVIA.Enums.YesNoType.Yes)
 
                     If BuildExportDocument Then
                         If sAttachmentName = "" Then
@@ -991,10 +991,10 @@ Public Class clsMELNEREX_Common
     End Sub
 
     ''' <summary>
-    ''' Exports the form's XtraReport. Returns False when the form, its report or strStream is
+    ''' Exports the form's XtraReport. Returns False when the form, its report or msStream is
     ''' Nothing. Extensions are fixed here, and ExportFileExtension is not used for forms.
     ''' </summary>
-    Public Function BuildExportDocument(typForm As cls_MELNEREX_Form, eAttachType As eEmailAttachFileType, ByRef strStream As MemoryStream, ByRef sAttachmentName As String, ByRef sContentType As String) As Boolean
+    Public Function BuildExportDocument(typForm As cls_MELNEREX_Form, eAttachType As eEmailAttachFileType, ByRef msStream As MemoryStream, ByRef sAttachmentName As String, ByRef sContentType As String) As Boolean
         'Purpose : Get the attachmentfile as long as it's of the correct type AND It contains information
         'Check attachment CAN be found, and check attachment type is correct (has the right file extension; But return content type)
 
@@ -1002,7 +1002,7 @@ Public Class clsMELNEREX_Common
             Dim sFileExt As String = String.Empty
             If typForm IsNot Nothing Then
                 If typForm._XtraReport IsNot Nothing Then
-                    If strStream IsNot Nothing Then
+                    If msStream IsNot Nothing Then
 
 
                         Select Case eAttachType
@@ -1031,9 +1031,9 @@ Public Class clsMELNEREX_Common
 
                         ' BuildExportMELNEREXForm puts in the application's connection details before
                         ' building the document.
-                        BuildExportDocument = BuildExportMELNEREXForm(typForm._XtraReport, eAttachType, strStream)
+                        BuildExportDocument = BuildExportMELNEREXForm(typForm._XtraReport, eAttachType, msStream)
 
-                        clsCommonFunctions.DebugWriteline("Stream length " & strStream.Length.ToString)
+                        clsCommonFunctions.DebugWriteline("Stream length " & msStream.Length.ToString)
                         If BuildExportDocument = True Then
                             If sAttachmentName = "" Then
                                 sAttachmentName = typForm.Name.Trim & sFileExt
