@@ -204,11 +204,11 @@ Public Class clsEvent
         Dim bSuccess As Boolean = False
         Try
 
-            Dim strSQL As New System.Text.StringBuilder
-            strSQL.AppendLine("SELECT TMS_TransportPackageLine.ConsignmentID, TMS_TransportPackageLine.CNItemLineID")
-            strSQL.AppendLine("FROM TMS_TransportPackageLine ")
-            strSQL.AppendLine("WHERE TMS_TransportPackageLine.TransportPackageID = " & lTransportPackageID)
-            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(strSQL.ToString)
+            Dim sbSQL As New System.Text.StringBuilder
+            sbSQL.AppendLine("SELECT TMS_TransportPackageLine.ConsignmentID, TMS_TransportPackageLine.CNItemLineID")
+            sbSQL.AppendLine("FROM TMS_TransportPackageLine ")
+            sbSQL.AppendLine("WHERE TMS_TransportPackageLine.TransportPackageID = " & lTransportPackageID)
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(sbSQL.ToString)
             Dim lConsignmentID As Long
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType.Error_
@@ -610,14 +610,14 @@ Public Class clsEvent
             ' CNItemLineID 0.
             If lstPlanningIDs.Count > 0 Then
 
-                Dim sbSQL As String = ""
-                sbSQL = " SELECT DISTINCT TMS_ManifestLine.ConsignmentID, TMS_ManifestLine.CNItemLineID FROM TMS_ManifestLine "
-                sbSQL &= " WHERE TMS_ManifestLine.ManifestID = " & lManifestID
-                sbSQL &= " AND ManifestType IN (" & eManifestType & ") "
+                Dim sSQL As String = ""
+                sSQL = " SELECT DISTINCT TMS_ManifestLine.ConsignmentID, TMS_ManifestLine.CNItemLineID FROM TMS_ManifestLine "
+                sSQL &= " WHERE TMS_ManifestLine.ManifestID = " & lManifestID
+                sSQL &= " AND ManifestType IN (" & eManifestType & ") "
                 ' The Long IDs are joined as plain digits. For example, {12, 15} gives
                 ' "PrevPlanningID IN (12,15)".
-                sbSQL &= " AND TMS_ManifestLine.PrevPlanningID IN (" & String.Join(",", lstPlanningIDs) & ")"
-                sbSQL &= " AND TMS_ManifestLine.TransportPackageID = 0 " & vbCrLf
+                sSQL &= " AND TMS_ManifestLine.PrevPlanningID IN (" & String.Join(",", lstPlanningIDs) & ")"
+                sSQL &= " AND TMS_ManifestLine.TransportPackageID = 0 " & vbCrLf
                 ' lTransportPackageID only turns on the package half. That half is not filtered to
                 ' this package, so it covers every package line on the manifest that came from the
                 ' listed planning IDs.
@@ -626,16 +626,16 @@ Public Class clsEvent
                     ' ConsignmentID and CNItemLineID pair can appear once from loose lines and
                     ' once from package lines. The second insert is then dropped by the duplicate
                     ' check in GetSQL_Insert_Event.
-                    sbSQL &= " UNION ALL " & vbCrLf
-                    sbSQL &= " SELECT DISTINCT TMS_TransportPackageLine.ConsignmentID, TMS_TransportPackageLine.CNItemLineID FROM TMS_ManifestLine "
-                    sbSQL &= " INNER JOIN TMS_TransportPackageLine ON TMS_TransportPackageLine.TransportPackageID = TMS_ManifestLine.TransportPackageID "
-                    sbSQL &= " WHERE TMS_ManifestLine.ManifestID = " & lManifestID
-                    sbSQL &= " AND ManifestType IN (" & eManifestType & ") "
-                    sbSQL &= " AND TMS_ManifestLine.PrevPlanningID IN (" & String.Join(",", lstPlanningIDs) & ")"
-                    sbSQL &= " AND TMS_ManifestLine.TransportPackageID > 0 "
+                    sSQL &= " UNION ALL " & vbCrLf
+                    sSQL &= " SELECT DISTINCT TMS_TransportPackageLine.ConsignmentID, TMS_TransportPackageLine.CNItemLineID FROM TMS_ManifestLine "
+                    sSQL &= " INNER JOIN TMS_TransportPackageLine ON TMS_TransportPackageLine.TransportPackageID = TMS_ManifestLine.TransportPackageID "
+                    sSQL &= " WHERE TMS_ManifestLine.ManifestID = " & lManifestID
+                    sSQL &= " AND ManifestType IN (" & eManifestType & ") "
+                    sSQL &= " AND TMS_ManifestLine.PrevPlanningID IN (" & String.Join(",", lstPlanningIDs) & ")"
+                    sSQL &= " AND TMS_ManifestLine.TransportPackageID > 0 "
                 End If
 
-                Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(sbSQL)
+                Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
 
                 Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                     Case TrueFalseErrorType.Error_
@@ -697,18 +697,18 @@ Public Class clsEvent
         Try
             If clsClientPreferences.GetClientPrefYesNo("ENABLE_EVENTS", typConnection, YesNoType.No) = YesNoType.No Then Return True
 
-            Dim sbSQL As String = ""
+            Dim sSQL As String = ""
             ' This half collects loose lines, meaning lines with no transport package. With a
             ' consignment ID it is limited to that consignment. With both IDs at 0 it covers every
             ' loose line on the manifest.
             If lConsignmentID > 0 Or (lConsignmentID = 0 AndAlso lTransportPackageID = 0) Then 'Consignment
-                sbSQL = " SELECT DISTINCT ConsignmentID, CNItemLineID FROM TMS_ManifestLine WHERE ManifestID = " & lManifestID
+                sSQL = " SELECT DISTINCT ConsignmentID, CNItemLineID FROM TMS_ManifestLine WHERE ManifestID = " & lManifestID
                 ' The enum values are concatenated as their numbers. Delivery, Linehaul,
                 ' DeliveryCollection and Run are the manifest types treated as deliveries here.
-                sbSQL &= " AND ManifestType IN (" & e_ManifestType.Delivery & ", " & e_ManifestType.Linehaul & ", " & e_ManifestType.DeliveryCollection & ", " & e_ManifestType.Run & ") "
-                sbSQL &= " AND TransportPackageID = 0 "
+                sSQL &= " AND ManifestType IN (" & e_ManifestType.Delivery & ", " & e_ManifestType.Linehaul & ", " & e_ManifestType.DeliveryCollection & ", " & e_ManifestType.Run & ") "
+                sSQL &= " AND TransportPackageID = 0 "
                 If lConsignmentID > 0 Then
-                    sbSQL &= " AND ConsignmentID = " & lConsignmentID
+                    sSQL &= " AND ConsignmentID = " & lConsignmentID
                 End If
             End If
             ' This half collects lines inside packages, expanded through TMS_TransportPackageLine.
@@ -717,18 +717,18 @@ Public Class clsEvent
             If lTransportPackageID > 0 OrElse (lConsignmentID = 0 AndAlso lTransportPackageID = 0) Then 'Package
                 ' UNION ALL is only added when both halves are built, which is the case where both
                 ' IDs are 0 or both are above 0.
-                If sbSQL.Length > 0 Then sbSQL &= " UNION ALL "
-                sbSQL &= " SELECT DISTINCT TMS_TransportPackageLine.ConsignmentID, TMS_TransportPackageLine.CNItemLineID "
-                sbSQL &= " FROM TMS_ManifestLine "
-                sbSQL &= " INNER JOIN TMS_TransportPackageLine ON TMS_TransportPackageLine.TransportPackageID = TMS_ManifestLine.TransportPackageID "
-                sbSQL &= " WHERE TMS_ManifestLine.ManifestID = " & lManifestID
-                sbSQL &= " AND TMS_ManifestLine.ManifestType IN (" & e_ManifestType.Delivery & ", " & e_ManifestType.Linehaul & ", " & e_ManifestType.DeliveryCollection & ", " & e_ManifestType.Run & ") "
-                sbSQL &= " AND TMS_ManifestLine.TransportPackageID > 0 "
+                If sSQL.Length > 0 Then sSQL &= " UNION ALL "
+                sSQL &= " SELECT DISTINCT TMS_TransportPackageLine.ConsignmentID, TMS_TransportPackageLine.CNItemLineID "
+                sSQL &= " FROM TMS_ManifestLine "
+                sSQL &= " INNER JOIN TMS_TransportPackageLine ON TMS_TransportPackageLine.TransportPackageID = TMS_ManifestLine.TransportPackageID "
+                sSQL &= " WHERE TMS_ManifestLine.ManifestID = " & lManifestID
+                sSQL &= " AND TMS_ManifestLine.ManifestType IN (" & e_ManifestType.Delivery & ", " & e_ManifestType.Linehaul & ", " & e_ManifestType.DeliveryCollection & ", " & e_ManifestType.Run & ") "
+                sSQL &= " AND TMS_ManifestLine.TransportPackageID > 0 "
                 If lTransportPackageID > 0 Then
-                    sbSQL &= " AND TMS_ManifestLine.TransportPackageID = " & lTransportPackageID
+                    sSQL &= " AND TMS_ManifestLine.TransportPackageID = " & lTransportPackageID
                 End If
             End If
-            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(sbSQL)
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
 
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType.Error_
@@ -766,29 +766,29 @@ Public Class clsEvent
         Try
             If clsClientPreferences.GetClientPrefYesNo("ENABLE_EVENTS", typConnection, YesNoType.No) = YesNoType.No Then Return True
 
-            Dim sbSQL As String = ""
+            Dim sSQL As String = ""
             If lConsignmentID > 0 Or (lConsignmentID = 0 AndAlso lTransportPackageID = 0) Then 'Consignment
-                sbSQL = " SELECT DISTINCT ConsignmentID, CNItemLineID FROM TMS_ManifestLine WHERE ManifestID = " & lManifestID
-                sbSQL &= " AND ManifestType IN (" & e_ManifestType.Pickup & ", " & e_ManifestType.VanToVanTransfer & ", " & e_ManifestType.Transfer & ") "
-                sbSQL &= " AND TransportPackageID = 0 "
+                sSQL = " SELECT DISTINCT ConsignmentID, CNItemLineID FROM TMS_ManifestLine WHERE ManifestID = " & lManifestID
+                sSQL &= " AND ManifestType IN (" & e_ManifestType.Pickup & ", " & e_ManifestType.VanToVanTransfer & ", " & e_ManifestType.Transfer & ") "
+                sSQL &= " AND TransportPackageID = 0 "
                 If lConsignmentID > 0 Then
-                    sbSQL &= " AND ConsignmentID = " & lConsignmentID
+                    sSQL &= " AND ConsignmentID = " & lConsignmentID
                 End If
             End If
             If lTransportPackageID > 0 OrElse (lConsignmentID = 0 AndAlso lTransportPackageID = 0) Then 'Package
                 ' UNION ALL is only added when both halves are built, which is the case where both
                 ' IDs are 0 or both are above 0.
-                If sbSQL.Length > 0 Then sbSQL &= " UNION ALL "
-                sbSQL &= " SELECT DISTINCT TMS_TransportPackageLine.ConsignmentID, TMS_TransportPackageLine.CNItemLineID FROM TMS_ManifestLine"
-                sbSQL &= " INNER JOIN TMS_TransportPackageLine ON TMS_TransportPackageLine.TransportPackageID = TMS_ManifestLine.TransportPackageID "
-                sbSQL &= " WHERE TMS_ManifestLine.ManifestID = " & lManifestID
-                sbSQL &= " AND TMS_ManifestLine.TransportPackageID > 0 "
-                sbSQL &= " AND ManifestType IN (" & e_ManifestType.Pickup & ", " & e_ManifestType.VanToVanTransfer & ", " & e_ManifestType.Transfer & ") "
+                If sSQL.Length > 0 Then sSQL &= " UNION ALL "
+                sSQL &= " SELECT DISTINCT TMS_TransportPackageLine.ConsignmentID, TMS_TransportPackageLine.CNItemLineID FROM TMS_ManifestLine"
+                sSQL &= " INNER JOIN TMS_TransportPackageLine ON TMS_TransportPackageLine.TransportPackageID = TMS_ManifestLine.TransportPackageID "
+                sSQL &= " WHERE TMS_ManifestLine.ManifestID = " & lManifestID
+                sSQL &= " AND TMS_ManifestLine.TransportPackageID > 0 "
+                sSQL &= " AND ManifestType IN (" & e_ManifestType.Pickup & ", " & e_ManifestType.VanToVanTransfer & ", " & e_ManifestType.Transfer & ") "
                 If lTransportPackageID > 0 Then
-                    sbSQL &= " AND TMS_ManifestLine.TransportPackageID = " & lTransportPackageID
+                    sSQL &= " AND TMS_ManifestLine.TransportPackageID = " & lTransportPackageID
                 End If
             End If
-            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(sbSQL)
+            Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(sSQL)
 
             Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
                 Case TrueFalseErrorType.Error_
@@ -828,34 +828,34 @@ Public Class clsEvent
         Dim sEventInfo As String = clsParam.GetParam(typEvent.EventTypeID, "EVENTTYPE", typConnection.chlHandler).TextField1
         If String.IsNullOrEmpty(sEventInfo) Then Return Nothing
 
-        Dim sSQL As New System.Text.StringBuilder
+        Dim sbSQL As New System.Text.StringBuilder
         ' The EVENTTYPE parameter's TextField1 names the stored SQL statements to run for this
         ' event type. If it is empty, the method returns Nothing before any query is made.
         Dim lstSQLStatements As List(Of cls_SQLStatements) = clsGridInfo.GetSQLStatements(" WHERE [Name] = " & typConnection.dbcConnector.Str2SQL(sEventInfo), typConnection)
         If lstSQLStatements IsNot Nothing AndAlso lstSQLStatements.Count > 0 Then
             For Each typSQL In lstSQLStatements
-                sSQL.Append(typSQL.SQL_Statement)
+                sbSQL.Append(typSQL.SQL_Statement)
                 ' Replace runs over the whole builder on every pass, so statements appended
                 ' earlier are substituted again, with the same values. All statements are sent as
                 ' one batch, and each one that returns rows adds a table to the DataSet.
-                sSQL.Replace("%LangID%", typConnection.chlHandler.Language.CurrentLanguageID)
-                sSQL.Replace("%ManifestID%", typEvent.ManifestID)
-                sSQL.Replace("%ConsignmentID%", typEvent.ConsignmentID)
-                sSQL.Replace("%CNItemLineID%", typEvent.CNItemLineID)
-                sSQL.Replace("%CustomerOrderID%", typEvent.CustomerOrderID)
-                sSQL.Replace("%StockOrderID%", typEvent.StockOrderID)
-                sSQL.Replace("%ReferenceID%", typEvent.ReferenceID)
+                sbSQL.Replace("%LangID%", typConnection.chlHandler.Language.CurrentLanguageID)
+                sbSQL.Replace("%ManifestID%", typEvent.ManifestID)
+                sbSQL.Replace("%ConsignmentID%", typEvent.ConsignmentID)
+                sbSQL.Replace("%CNItemLineID%", typEvent.CNItemLineID)
+                sbSQL.Replace("%CustomerOrderID%", typEvent.CustomerOrderID)
+                sbSQL.Replace("%StockOrderID%", typEvent.StockOrderID)
+                sbSQL.Replace("%ReferenceID%", typEvent.ReferenceID)
                 ' "%ReferenceID2%" does not contain "%ReferenceID%", so the order of these two
                 ' replacements does not matter.
-                sSQL.Replace("%ReferenceID2%", typEvent.ReferenceID2)
+                sbSQL.Replace("%ReferenceID2%", typEvent.ReferenceID2)
                 ' Numeric placeholders are put in without quotes, but the Guid is put in as a
                 ' quoted string literal. Stored statements must therefore not add their own quotes
                 ' around %EventGroupGuid%.
-                sSQL.Replace("%EventGroupGuid%", typConnection.dbcConnector.Str2SQL(typEvent.EventGroupGuid.ToString))
+                sbSQL.Replace("%EventGroupGuid%", typConnection.dbcConnector.Str2SQL(typEvent.EventGroupGuid.ToString))
             Next
         End If
 
-        Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(sSQL.ToString)
+        Dim dtsDataset As DataSet = typConnection.dbcConnector.GetDataSet(sbSQL.ToString)
         ' The result is Nothing only on a query error, on missing parameter text, or when no
         ' tables came back. An empty result still gives one empty DataView per returned table.
         Select Case typConnection.dbcConnector.DatasetIsEmpty(dtsDataset)
