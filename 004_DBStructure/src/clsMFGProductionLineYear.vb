@@ -152,19 +152,19 @@ Public Class clsMFGProductionLineYear
         Return sSQL
     End Function
     Public Shared Function UpdateMFG_ProductionLineYear(ByVal typMFG_ProductionLineYear As cls_MFG_ProductionLineYear, ByVal typConnection As IConnectionVars) As Boolean
-        Dim oReturn As Boolean = False
+        Dim bReturn As Boolean = False
         Try
             Dim sSQL As String = ""
             'Begin the transaction...
             typConnection.dbcConnector.BeginTransaction()
             'Execute the Update SQL...
             sSQL = GetSQL_Update_MFG_ProductionLineYear(typMFG_ProductionLineYear, typConnection)
-            oReturn = typConnection.dbcConnector.ExecTransaction(sSQL)
-            If oReturn Then
+            bReturn = typConnection.dbcConnector.ExecTransaction(sSQL)
+            If bReturn Then
                 'Commit!!!!
-                oReturn = typConnection.dbcConnector.CommitTransaction()
+                bReturn = typConnection.dbcConnector.CommitTransaction()
             End If
-            If Not oReturn Then
+            If Not bReturn Then
                 'The update failed so rollback 
                 'and display an error message...
                 typConnection.dbcConnector.RollbackTransaction()
@@ -174,22 +174,22 @@ Public Class clsMFGProductionLineYear
             typConnection.dbcConnector.RollbackTransaction()
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, excError, MsgBoxStyle.Critical)
         End Try
-        Return oReturn
+        Return bReturn
     End Function
     Public Shared Function InsertMFG_ProductionLineYear(ByVal typMFG_ProductionLineYear As cls_MFG_ProductionLineYear, ByVal typConnection As IConnectionVars) As Boolean
-        Dim oReturn As Boolean = False
+        Dim bReturn As Boolean = False
         Try
             Dim sSQL As String = ""
             'Begin the transaction...
             typConnection.dbcConnector.BeginTransaction()
             'Execute the Insert SQL...
             sSQL = GetSQL_Insert_MFG_ProductionLineYear(typMFG_ProductionLineYear, typConnection)
-            oReturn = typConnection.dbcConnector.ExecTransaction(sSQL)
-            If oReturn = True Then
+            bReturn = typConnection.dbcConnector.ExecTransaction(sSQL)
+            If bReturn = True Then
                 'Commit!!!
-                oReturn = typConnection.dbcConnector.CommitTransaction()
+                bReturn = typConnection.dbcConnector.CommitTransaction()
             End If
-            If oReturn = False Then
+            If bReturn = False Then
                 'The insert failed so rollback any changes
                 'and reset the insert we are can try again, 
                 'and display an error message...
@@ -201,7 +201,7 @@ Public Class clsMFGProductionLineYear
             typConnection.dbcConnector.RollbackTransaction()
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, excError, MsgBoxStyle.Critical)
         End Try
-        Return oReturn
+        Return bReturn
     End Function
     Public Shared Function GetSQL_Insert_MFG_ProductionLineYear(ByVal typMFG_ProductionLineYear As cls_MFG_ProductionLineYear, typConnection As IConnectionVars) As String
         Dim sSQL As String = ""
@@ -361,7 +361,7 @@ Public Class clsMFGProductionLineYear
     End Function
 
     Public Shared Function IsExist_MFG_ProductionLineYear(ByVal sCode As String, ByVal typConnection As IConnectionVars, Optional ByVal lExceptID As Long = 0) As Boolean
-        Dim oReturn As Boolean = False
+        Dim bReturn As Boolean = False
         Try
             Dim sSQL As String = ""
             sSQL = GetSQL_MFG_ProductionLineYear(typConnection, " WHERE [Name] = " & typConnection.dbcConnector.Str2SQL(sCode) & " AND [ID] <> " & lExceptID)
@@ -379,7 +379,7 @@ Public Class clsMFGProductionLineYear
         Catch excError As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, excError, MsgBoxStyle.Critical)
         End Try
-        Return oReturn
+        Return bReturn
     End Function
 
     Public Shared Function HasCalendarBeenSetUp(lProductionLineID As Long, dteStartDate As Date, typConnection As IConnectionVars) As Boolean
