@@ -6,10 +6,10 @@
 set -e
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
-CONFIG=002_CalteFen/src/bin/Release/net48
+CONFIG=CalteFen/src/bin/Release/net48
 case "$1" in
     client) DIR=Client/bin/Release/net48; EXE=Client.exe ;;
-    server) DIR=003_TalleRel/src/bin/Release/net48; EXE=TalleRel.exe ;;
+    server) DIR=TalleRel/src/bin/Release/net48; EXE=TalleRel.exe ;;
     config) DIR=$CONFIG; EXE=CalteFen.exe ;;
     *) echo "usage: $0 client|server|config [arguments]"; exit 2 ;;
 esac

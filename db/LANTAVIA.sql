@@ -169,7 +169,7 @@ CREATE TABLE [GridInfo_ML] (
 )
 GO
 
--- ---------------------------------------------------------------- Security (007_BrataTec)
+-- ---------------------------------------------------------------- Security (BrataTec)
 
 CREATE TABLE [User] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
@@ -336,7 +336,7 @@ CREATE TABLE [WebUser] (
 )
 GO
 
--- ---------------------------------------------------------------- Pricing and preferences (004_DBStructure)
+-- ---------------------------------------------------------------- Pricing and preferences (DBStructure)
 
 CREATE TABLE [PricingHeader] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
@@ -494,7 +494,7 @@ CREATE TABLE [PromotionPriceAltProduct] (
 GO
 
 -- Products with their units, costs, styles and report groups, as frmProductPriceLevels reads them
--- (column types as the 005 entity classes hold them).
+-- (column types as the LANTAVIA.Entities classes hold them).
 CREATE TABLE [Product] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
     [PrincipalID] bigint NOT NULL DEFAULT 0,
@@ -813,7 +813,7 @@ CREATE TABLE [ClientPreferences] (
 )
 GO
 
--- ---------------------------------------------------------------- System, branches, warehouses, work centres (004_DBStructure)
+-- ---------------------------------------------------------------- System, branches, warehouses, work centres (DBStructure)
 
 CREATE TABLE [ModulesAvailable] (
     [ID] int NOT NULL PRIMARY KEY,
@@ -933,7 +933,7 @@ CREATE TABLE [MFG_WorkCentreShift] (
 )
 GO
 
--- ---------------------------------------------------------------- Custom fields of debtors, creditors and products (004_DBStructure)
+-- ---------------------------------------------------------------- Custom fields of debtors, creditors and products (DBStructure)
 
 CREATE TABLE [DebtorCustomField] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
@@ -977,7 +977,7 @@ CREATE TABLE [ProductCustomField] (
 )
 GO
 
--- ---------------------------------------------------------------- Transport tables that pricing codes price by (004_DBStructure; types as the entity classes hold them)
+-- ---------------------------------------------------------------- Transport tables that pricing codes price by (DBStructure; types as the entity classes hold them)
 
 CREATE TABLE [ChargeZone] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
@@ -1338,7 +1338,7 @@ CREATE TABLE [WMS_BinClass] (
 )
 GO
 
--- ---------------------------------------------------------------- Warehouse: purchase credits and requests, transfers, a customer's stock messages (004_DBStructure)
+-- ---------------------------------------------------------------- Warehouse: purchase credits and requests, transfers, a customer's stock messages (DBStructure)
 
 CREATE TABLE [PurchaseCredit] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
@@ -1555,7 +1555,7 @@ CREATE TABLE [GM_STROut_rec] (
 )
 GO
 
--- ---------------------------------------------------------------- Finance and manufacturing (004_DBStructure; types as the entity classes hold them)
+-- ---------------------------------------------------------------- Finance and manufacturing (DBStructure; types as the entity classes hold them)
 
 CREATE TABLE [Shift] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
@@ -2559,7 +2559,7 @@ CREATE TABLE [UnavailableDates] (
 )
 GO
 
--- ---------------------------------------------------------------- E-mail and SMS (004_DBStructure; the server's e-mail and SMS tasks)
+-- ---------------------------------------------------------------- E-mail and SMS (DBStructure; the server's e-mail and SMS tasks)
 
 CREATE TABLE [Email] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
@@ -2662,7 +2662,7 @@ CREATE TABLE [SMSTemplate] (
 )
 GO
 
--- ---------------------------------------------------------------- Server tasks: print requests, SMS log, journal sync, stored documents (004_DBStructure)
+-- ---------------------------------------------------------------- Server tasks: print requests, SMS log, journal sync, stored documents (DBStructure)
 
 CREATE TABLE [PrintRequest] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
@@ -2789,7 +2789,7 @@ CREATE TABLE [DocumentStorage] (
 )
 GO
 
--- ---------------------------------------------------------------- Server sessions and queue (003_TalleRel, 004 clsServerQueue)
+-- ---------------------------------------------------------------- Server sessions and queue (TalleRel, DBStructure clsServerQueue)
 
 CREATE TABLE [ServerQueue] (
     [ID] bigint IDENTITY(1,1) NOT NULL PRIMARY KEY,
@@ -2978,7 +2978,7 @@ INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmPromotionPrice_12',
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmRounding_1', 'Please choose a rounding direction for every digit.')
 GO
 
--- The status and type lists that 004 looks up by their enum value (clsParamVar.GetID / GetEnum
+-- The status and type lists that DBStructure looks up by their enum value (clsParamVar.GetID / GetEnum
 -- search NumField1, the list's enum column): each member of the list's enum, its number in
 -- NumField1 and in Code; and the rows that lists above and below lack (customer order statuses,
 -- record lock types), found by NumField1 alone.
@@ -3504,7 +3504,7 @@ CREATE TABLE [FMS_CreditorInvoiceDist] (
 )
 GO
 
--- The texts of the message keys that the screens of 004 and 007, and the classes they call, show
+-- The texts of the message keys that the screens of DBStructure and BrataTec, and the classes they call, show
 -- (MLMsg_Handler, GetMLMessage); %V1%, %V2%, ... are the values each caller hands in.
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsArchiveTable_1', 'Table %V1% cannot be archived: it could not be read (%V2%).')
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsArchiveTable_2', 'Table %V1% cannot be archived: its parent table could not be read (%V2%).')
@@ -3929,7 +3929,7 @@ INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('frmSupport_8', 'There 
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsMasterBatch_StockIssued', 'Stock has already been issued to these batches: %V1% Continue?')
 GO
 
--- ---------------------------------------------------------------- Business layer: transport, warehouse, orders and their lists (004_DBStructure)
+-- ---------------------------------------------------------------- Business layer: transport, warehouse, orders and their lists (DBStructure)
 
 -- Transport: consignments, manifests, freight
 CREATE TABLE [Address] (
@@ -9099,7 +9099,7 @@ CREATE TABLE [ServerLabelVerification] (
 )
 GO
 
--- Warehouse: the number series and grid queries that 004's warehouse classes read.
+-- Warehouse: the number series and grid queries that DBStructure's warehouse classes read.
 -- Number series (clsCommonFunctions.GenerateNumber): NumField1 the length, NumField2 the first
 -- number, TextField1/TextField2 the table and column, TextField3 the prefix.
 INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [TextField1], [TextField2], [TextField3], [TextField4]) VALUES ('AUTO_NUMBER', 'STOCK_PUTAWAY', 'Put-away number', 6, 1, 'WMS_PutAway', 'PutAwayNo', 'PA', '')

@@ -1,4 +1,4 @@
--- Log.dat: the system log file (001_LogSystem Processor, frmLogViewer; the Handler's error log).
+-- Log.dat: the system log file (LogSystem Processor, frmLogViewer; the Handler's error log).
 -- Plain T-SQL; the SQL Server / Access stand-in (stubs/SqlServerStandIn) builds a new Log.dat from it.
 
 CREATE TABLE [SystemLog] (

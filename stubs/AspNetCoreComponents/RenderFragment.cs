@@ -1,4 +1,4 @@
-// Stand-in for the two Microsoft.AspNetCore.Components types that 005_LANTAVIAEntities names
+// Stand-in for the two Microsoft.AspNetCore.Components types that LANTAVIA.Entities names
 // (Dashboard/Tiles/ListingTile.cs). No served version of that package targets .NET Framework,
 // so this file is compiled into LANTAVIA.Entities. It renders nothing itself.
 namespace Microsoft.AspNetCore.Components.Rendering

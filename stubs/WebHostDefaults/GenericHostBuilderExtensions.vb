@@ -2,7 +2,7 @@
 ' on .NET Framework 4.8 holds: the served ASP.NET Core for net48 is 2.3, whose web host is not yet
 ' part of the generic Host. It hands on to ASP.NET Core 2.3's own web host: the caller configures a
 ' WebHost.CreateDefaultBuilder(), which runs as a hosted service of the generic host, so the
-' host's Start and StopAsync start and stop the web host too. Compiled into 003_TalleRel.
+' host's Start and StopAsync start and stop the web host too. Compiled into TalleRel.
 Imports System.Threading
 Imports Microsoft.AspNetCore
 Imports Microsoft.AspNetCore.Hosting

@@ -13,7 +13,7 @@ Public Class MessagingTests
     Private ReadOnly _lDebtorID As Long
 
     ''' <summary>
-    ''' A database of its own per test (004 caches parameters by database name), the seed user logged
+    ''' A database of its own per test (DBStructure caches parameters by database name), the seed user logged
     ''' in (the e-mail log's lists and number series come from the seed) and a debtor with two addresses.
     ''' </summary>
     Public Sub New()

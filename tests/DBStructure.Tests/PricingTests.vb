@@ -2,7 +2,7 @@ Imports Client
 Imports LANTAVIA.Enums
 
 ''' <summary>
-''' The pricing and preference screens of 004 as the client's menu opens them, each
+''' The pricing and preference screens of DBStructure as the client's menu opens them, each
 ''' test on a new stand-in database (PricingTestN) with the seed user logged in.
 ''' </summary>
 Public Class PricingTests
@@ -13,7 +13,7 @@ Public Class PricingTests
     Private Shared _iTest As Integer
 
     Public Sub New()
-        ' A database of its own per test: 004 keeps client preferences cached by database name, and the
+        ' A database of its own per test: DBStructure keeps client preferences cached by database name, and the
         ' stand-in's write-ahead log of a deleted database would be replayed into a new one of that name.
         _iTest += 1
         Dim sDatabase As String = "PricingTest" & _iTest

@@ -3,7 +3,7 @@ Imports LANTAVIA.Entities
 Imports LANTAVIA.Enums
 
 ''' <summary>
-''' The SQL forms 004's business classes send that SQL Server accepts, and the database's own
+''' The SQL forms DBStructure's business classes send that SQL Server accepts, and the database's own
 ''' procedures and functions, run on the stand-in through the client's connection, each sent by
 ''' the business class or server queue whose job needs it: a number written before a keyword, an
 ''' UPDATE of a joined alias (in a batch with a table variable and a cursor), table functions in

@@ -8,7 +8,7 @@ Imports TalleRel
 Imports Xunit
 
 ''' <summary>
-''' The server (003) as clsService starts it, on the settings file the configuration tool writes
+''' The server (TalleRel) as clsService starts it, on the settings file the configuration tool writes
 ''' (IniFile) and the database stand-in: the refused licence check, and behind it the web host,
 ''' the user control server, the server queue, the e-mail and print processors and the installer.
 ''' </summary>

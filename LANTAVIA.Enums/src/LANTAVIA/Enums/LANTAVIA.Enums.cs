@@ -1083,7 +1083,7 @@ namespace LANTAVIA.Enums
         UserGroupID = 2,
         // Names the callers use for the members above.
         // The member names the kind of ID in SearchKey: a user ID finds that user's groups, a
-        // group ID finds that group's users (007 Mod_User_UserGroup.GetUser_UserGroupDetail).
+        // group ID finds that group's users (BrataTec Mod_User_UserGroup.GetUser_UserGroupDetail).
         enumUserID = UserID, SearchByUserGroup = UserID,
         SearchByUser = UserGroupID, UserGroup = UserGroupID
     }
