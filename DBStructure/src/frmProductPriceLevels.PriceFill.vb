@@ -85,7 +85,7 @@ Partial Public Class frmProductPriceLevels
                                 For iRowIndex As Integer = 0 To .Rows_Count - 1
                                     Dim currentValue As Decimal = gcmlFunction.GetValue(.Item(iRowIndex, grdPriceLevel.ColIndex(_typPriceLevel(iDiscIndex).ID)).ToString(), 6)
                                     decNewPrice = Math.Round((currentValue - (currentValue * (decPrice / 100))), intDecimals)
-                                    decNewPrice = GetCustomisedRoundingResult(decNewPrice)
+                                    decNewPrice = GetCustomisedRoundingResult(decNewPrice, intDecimals)
                                     ' In grid-percentage mode a result of 0 is not written, so the
                                     ' existing price stays.
                                     If decNewPrice <> 0 Then
@@ -106,7 +106,7 @@ Partial Public Class frmProductPriceLevels
                                     ' price. For example, a cost of 10.00 at 25 gives 12.50.
                                     Dim currentValue As Decimal = Val(.Item(iRowIndex, iCostPriceCol).ToString)
                                     decNewPrice = Math.Round((currentValue + (currentValue * (decMarkUp / 100))), intDecimals)
-                                    decNewPrice = GetCustomisedRoundingResult(decNewPrice)
+                                    decNewPrice = GetCustomisedRoundingResult(decNewPrice, intDecimals)
                                     If decNewPrice <> 0 Then
                                         .Item(iRowIndex, grdPriceLevel.ColIndex(_typPriceLevel(iLvl).ID)) = decNewPrice
                                         If _typDefaultValueVar.GetValue_DefaultValue("SHOW_PRICES_INCLUDING_GST") = clsYesNoVar.Yes(_typConnection) Then
@@ -124,7 +124,7 @@ Partial Public Class frmProductPriceLevels
                                         ' get a price built from 0.
                                         Dim currentValue As Decimal = Val(.Item(iRowIndex, .ColIndex(_typPriceLevel(iLvl).ID)).ToString)
                                         decNewPrice = Math.Round((currentValue + (currentValue * (decPriceUp / 100))), intDecimals)
-                                        decNewPrice = GetCustomisedRoundingResult(decNewPrice)
+                                        decNewPrice = GetCustomisedRoundingResult(decNewPrice, intDecimals)
                                         .Item(iRowIndex, .ColIndex(_typPriceLevel(iLvl).ID)) = decNewPrice
                                         If _typDefaultValueVar.GetValue_DefaultValue("SHOW_PRICES_INCLUDING_GST") = clsYesNoVar.Yes(_typConnection) Then
                                             decNewPrice = gcmlFunction.RoundNumber(decNewPrice * (1 + (clsTax.GetDefaultTaxRate(_typConnection) / 100)), intDecimals)
@@ -137,7 +137,7 @@ Partial Public Class frmProductPriceLevels
                                         ' at 2 decimals becomes 11.00 (banker's rounding gives
                                         ' 10.995 to 11.00).
                                         decNewPrice = Math.Round(Val(.Item(iRowIndex, .ColIndex(_typPriceLevel(iLvl).ID)).ToString) + decPriceUp, intDecimals)
-                                        decNewPrice = GetCustomisedRoundingResult(decNewPrice)
+                                        decNewPrice = GetCustomisedRoundingResult(decNewPrice, intDecimals)
                                         .Item(iRowIndex, .ColIndex(_typPriceLevel(iLvl).ID)) = decNewPrice
                                         If _typDefaultValueVar.GetValue_DefaultValue("SHOW_PRICES_INCLUDING_GST") = clsYesNoVar.Yes(_typConnection) Then
                                             decNewPrice = gcmlFunction.RoundNumber(decNewPrice * (1 + (clsTax.GetDefaultTaxRate(_typConnection) / 100)), intDecimals)
@@ -150,7 +150,7 @@ Partial Public Class frmProductPriceLevels
                                     For iRowIndex As Integer = 0 To .Rows_Count - 1
                                         Dim currentValue As Decimal = Val(.Item(iRowIndex, .ColIndex(_typPriceLevel(iLvl).ID)).ToString)
                                         decNewPrice = Math.Round((currentValue - (currentValue * (decPriceUp / 100))), intDecimals)
-                                        decNewPrice = GetCustomisedRoundingResult(decNewPrice)
+                                        decNewPrice = GetCustomisedRoundingResult(decNewPrice, intDecimals)
                                         .Item(iRowIndex, .ColIndex(_typPriceLevel(iLvl).ID)) = decNewPrice
                                         If _typDefaultValueVar.GetValue_DefaultValue("SHOW_PRICES_INCLUDING_GST") = clsYesNoVar.Yes(_typConnection) Then
                                             decNewPrice = gcmlFunction.RoundNumber(decNewPrice * (1 + (clsTax.GetDefaultTaxRate(_typConnection) / 100)), intDecimals)
@@ -160,7 +160,7 @@ Partial Public Class frmProductPriceLevels
                                 ElseIf rdoDollars.Checked = True Then
                                     For iRowIndex As Integer = 0 To .Rows_Count - 1
                                         decNewPrice = Math.Round(Val(.Item(iRowIndex, .ColIndex(_typPriceLevel(iLvl).ID)).ToString) - decPriceUp, intDecimals)
-                                        decNewPrice = GetCustomisedRoundingResult(decNewPrice)
+                                        decNewPrice = GetCustomisedRoundingResult(decNewPrice, intDecimals)
                                         .Item(iRowIndex, .ColIndex(_typPriceLevel(iLvl).ID)) = decNewPrice
                                         If _typDefaultValueVar.GetValue_DefaultValue("SHOW_PRICES_INCLUDING_GST") = clsYesNoVar.Yes(_typConnection) Then
                                             decNewPrice = gcmlFunction.RoundNumber(decNewPrice * (1 + (clsTax.GetDefaultTaxRate(_typConnection) / 100)), intDecimals)
@@ -172,7 +172,7 @@ Partial Public Class frmProductPriceLevels
                                 For iRowIndex As Integer = 0 To .Rows_Count - 1
                                     ' Every product row gets the same entered amount.
                                     decNewPrice = Math.Round(decPriceUp, intDecimals)
-                                    decNewPrice = GetCustomisedRoundingResult(decNewPrice)
+                                    decNewPrice = GetCustomisedRoundingResult(decNewPrice, intDecimals)
                                     .Item(iRowIndex, .ColIndex(_typPriceLevel(iLvl).ID)) = decNewPrice
                                     If _typDefaultValueVar.GetValue_DefaultValue("SHOW_PRICES_INCLUDING_GST") = clsYesNoVar.Yes(_typConnection) Then
                                         decNewPrice = gcmlFunction.RoundNumber(decNewPrice * (1 + (clsTax.GetDefaultTaxRate(_typConnection) / 100)), intDecimals)
@@ -197,7 +197,7 @@ Partial Public Class frmProductPriceLevels
     ''' Moves the last digit present in the amount's text to the configured ending for that digit.
     ''' The amount comes back unchanged when rounding is off or an error is reported.
     ''' </summary>
-    Private Function GetCustomisedRoundingResult(decAmount As Decimal) As Decimal
+    Private Function GetCustomisedRoundingResult(decAmount As Decimal, intDecimals As Integer) As Decimal
         GetCustomisedRoundingResult = decAmount
         Dim RoundingCentsVal As Integer = 0
         Try
@@ -207,10 +207,8 @@ Partial Public Class frmProductPriceLevels
                 Dim lNoOfDigit As Long
                 ' The unit is whatever the last printed digit stands for. "12.34" has length 5
                 ' with "." at position 3, so the unit is 1/10^(5-3) = 0.01. With no "." the unit
-                ' is 1. This runs after Math.Round, so the digit used is the one left by the
-                ' chosen number of decimals.
-                Dim intDecimals As Integer = 2
-                If cmbRoundToNoOfDecimal.SelectedIndex >= 0 Then intDecimals = cmbRoundToNoOfDecimal.SelectedIndex
+                ' is 1. This runs after Math.Round, so the digit used is the one left by
+                ' intDecimals, the number of decimals the caller rounded to.
                 Dim strAmount As String = decAmount.ToString("F" & intDecimals)
                 lNoOfDigit = strAmount.Length
                 RoundingCentsVal = Val(strAmount.Substring(lNoOfDigit - 1))
