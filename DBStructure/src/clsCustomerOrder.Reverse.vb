@@ -159,7 +159,9 @@ Partial Public Class clsCustomerOrder
                     End If
                     clsAuditLog.AuditLog(ENumAuditLog_SourceName.Customer_Order, EnumAuditLog_Action.Reverse_Despatch_To_Office, typCustomerOrder.ID, "Order No: " & typCustomerOrder.OrderNo & "-" & typCustomerOrder.BackOrderNo, typConnection, True)
                 Case Else
-                    bResult = clsCustomerOrderLine.RollbackCommitments(lCustomerOrderID, False, typCustomerOrder.DispatchBinID, typConnection, True, False, False, typCustomerOrder._OrigOperationalStatusID)
+                    If bResult Then
+                        bResult = clsCustomerOrderLine.RollbackCommitments(lCustomerOrderID, False, typCustomerOrder.DispatchBinID, typConnection, True, False, False, typCustomerOrder._OrigOperationalStatusID)
+                    End If
                     clsAuditLog.AuditLog(ENumAuditLog_SourceName.Customer_Order, EnumAuditLog_Action.Reverse_Despatch_To_Office, typCustomerOrder.ID, "Order No: " & typCustomerOrder.OrderNo & "-" & typCustomerOrder.BackOrderNo, typConnection, True)
             End Select
 
@@ -501,7 +503,7 @@ Partial Public Class clsCustomerOrder
                     If bResult = False Then Exit For
                 End If
             Next
-            If bShortStock Then
+            If bResult And bShortStock Then
                 strSQL = "UPDATE CustomerOrder SET OperationalStatusID = " & clsCustomerOrderPhysicalStatusVariables.GetStatusID(eCustOrdPhysicalStatus.Standby, typConnection)
                 strSQL = strSQL & " WHERE ID = " & typCustomerOrder.ID
                 bResult = typConnection.dbcConnector.ExecTransaction(strSQL)
