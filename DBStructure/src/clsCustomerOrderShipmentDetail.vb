@@ -647,6 +647,8 @@ Public Class clsCustomerOrderShipmentDetail
           bSuccess = typConnection.dbcConnector.ExecTransaction(sSQL)
           ' Stops at the first failed insert. Later lines are not written and False is returned.
           If Not bSuccess Then Exit For
+          ' The line takes its new ID, which its labels are saved under.
+          objOrderShipmentDetail.ID = typConnection.dbcConnector.Identity()
 
         Next objOrderShipmentDetail
 

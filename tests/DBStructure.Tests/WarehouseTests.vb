@@ -368,4 +368,28 @@ Public Class WarehouseTests
         Assert.Equal("", gchlHandler.GetMessageHistory())
     End Sub
 
+    <Fact>
+    Public Sub AnOrdersShipmentLinesSavedAgainKeepTheirLabels()
+        Dim typOrder As New cls_CustomerOrder With {.OrderNo = "CO5", .CustomerID = _lDebtorID, .PrincipalID = _lPrincipalID, .WarehouseID = _lWarehouseID,
+            .OrderDate = Today, .DeliveryDate = Today, .DateEntered = Now, .LastUpdated = Now, .DeliveryRequired = YesNoType.No}
+        SaveCustomerOrder(typOrder)
+        ' A carton of the order with its label, as stored.
+        Dim lCartonID As Long = Insert("INSERT INTO [Param] ([Param], [Code], [Description], [NumField8]) VALUES ('PACKAGE_TYPE', 'CTN', 'Carton', 0)")
+        Dim lDetailID As Long = Insert("INSERT INTO [OrderShipmentDetail] ([ReferenceTypeID], [ReferenceID], [Qty], [PackageTypeID]) VALUES (@Type, @OrderID, 1, @CartonID)",
+                                       New Hashtable From {{"@Type", CInt(ReferenceType.eCustomerOrder)}, {"@OrderID", typOrder.ID}, {"@CartonID", lCartonID}})
+        Insert("INSERT INTO [OrderShipmentDetailLabel] ([OrderShipmentDetailID], [ItemNo], [Barcode]) VALUES (@DetailID, 1, 'LBL1')", New Hashtable From {{"@DetailID", lDetailID}})
+
+        ' Loaded, then its lines and their labels saved again: the labels are found under the line's new ID.
+        DBStructure.clsCustomerOrder.GetOrderShipmentDetails(typOrder, gtypConnection)
+        With gtypConnection.dbcConnector
+            Assert.True(.BeginTransaction())
+            Assert.True(DBStructure.clsCustomerOrderShipmentDetail.SaveOrderShipmentDetails(typOrder, gtypConnection), Why())
+            Assert.True(.CommitTransaction())
+        End With
+        Assert.True(DBStructure.clsCustomerOrderShipmentDetail.SaveOrderShipmentDetailLabels(typOrder, gtypConnection), Why())
+        Dim typReloaded As New cls_CustomerOrder With {.ID = typOrder.ID}
+        DBStructure.clsCustomerOrder.GetOrderShipmentDetails(typReloaded, gtypConnection)
+        Assert.Equal("LBL1", Assert.Single(Assert.Single(typReloaded.CustomerOrderShipmentDetails)._CustomerOrderShipmentDetailLabels).Barcode)
+    End Sub
+
 End Class
