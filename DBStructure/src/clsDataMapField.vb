@@ -379,16 +379,15 @@ Public Class clsDataMapField
     ''' <summary>
     ''' Feeds one character into a state machine held in WorkingMapInstruction. Text builds up in
     ''' WorkingString until a separator (. @ ( ) ,) stores it in the field for the current mode and
-    ''' moves to the next mode. The separators themselves are never added to the text, and errors
-    ''' are swallowed here.
+    ''' moves to the next mode. The separators themselves are never added to the text, except a '.'
+    ''' in a constant, a format code or a replace character, and errors are swallowed here.
     ''' </summary>
     Private Function PoplulateInstruction(ByVal c As Char, ByRef WorkingMapInstruction As WorkingMapInstruction, ByRef sCurrentInstruction As String)
         Try
             With WorkingMapInstruction
                 Select Case c
-                    ' A '.' is consumed as a separator in every mode and is kept as text only in
-                    ' the Replace new-character position. So a format code "dd.MM.yyyy" is stored
-                    ' as "ddMMyyyy".
+                    ' A '.' separates table and field. In a constant, a format code and the
+                    ' Replace characters it is text, so "dd.MM.yyyy" stays as it is.
                     Case "."
                         Select Case WorkingMapInstruction.MapInstructionMode
                             Case MapInstructionMode.DestinationTable
@@ -399,18 +398,20 @@ Public Class clsDataMapField
                                 WorkingMapInstruction.WorkingSourceTable = WorkingMapInstruction.WorkingString
                                 WorkingMapInstruction.WorkingString = ""
                                 WorkingMapInstruction.MapInstructionMode = MapInstructionMode.SourceField
-                            ' In Replace mode CommaCount gives the position: 0 is the source table
-                            ' and 2 the new character. CommaCount counts every comma since the
-                            ' start of the instruction, so any comma before '(' shifts these
-                            ' positions.
+                            ' In Replace mode CommaCount gives the position: 0 is the source table,
+                            ' 1 the old and 2 the new character. CommaCount counts every comma
+                            ' since the start of the instruction, so any comma before '(' shifts
+                            ' these positions.
                             Case MapInstructionMode.Replace
                                 If WorkingMapInstruction.CommaCount = 0 Then
                                     WorkingMapInstruction.WorkingSourceTable = WorkingMapInstruction.WorkingString
                                     WorkingMapInstruction.MapInstructionMode = MapInstructionMode.SourceField
                                     WorkingMapInstruction.WorkingString = ""
-                                ElseIf WorkingMapInstruction.CommaCount = 2 Then
+                                Else
                                     WorkingMapInstruction.WorkingString &= c
                                 End If
+                            Case MapInstructionMode.ConstantValue, MapInstructionMode.MapFormatCode
+                                WorkingMapInstruction.WorkingString &= c
 
                         End Select
                     Case "@"

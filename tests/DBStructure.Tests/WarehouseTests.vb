@@ -392,4 +392,20 @@ Public Class WarehouseTests
         Assert.Equal("LBL1", Assert.Single(Assert.Single(typReloaded.CustomerOrderShipmentDetails)._CustomerOrderShipmentDetailLabels).Barcode)
     End Sub
 
+    <Fact>
+    Public Sub ADataMapKeepsTheDotsOfAConstantAndOfAReplacedCharacter()
+        Dim dtsLayout As New DataSet("Dest")
+        dtsLayout.Tables.Add("Out").Columns.Add("Rate")
+        dtsLayout.Tables("Out").Columns.Add("Name")
+        Dim typMap As New DBStructure.cls_DataMap
+        Dim typDefinition As New DBStructure.clsDataMapDefinition With {.DestFileSchema = dtsLayout.GetXmlSchema,
+            .DataMapInstructionText = "Out.Rate = @Value(1.5)" & vbCrLf & "Out.Name = @Replace(In.Name, ""."", ""-"")"}
+        typDefinition.DataMapInstructionList = typMap.CreateDataMapInstructionList_FromMappingInstructionText(typDefinition)
+        Dim dtsSource As New DataSet
+        dtsSource.Tables.Add("In").Columns.Add("Name")
+        dtsSource.Tables("In").Rows.Add("A.B")
+        Dim drOut As DataRow = Assert.Single(typMap.MapFromDatasetToDataset(typDefinition, dtsSource, gtypConnection).Tables("Out").Rows.Cast(Of DataRow))
+        Assert.Equal({"1.5", "A-B"}, {drOut("Rate"), drOut("Name")})
+    End Sub
+
 End Class
