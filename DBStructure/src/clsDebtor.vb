@@ -208,6 +208,8 @@ Public Class clsDebtor
                 typDebtor.OperationalAddressID = clsAddress.SaveAddress(typDebtor.OperationalAddress, typConnection)
                 If typDebtor.OperationalAddressID > -1 Then
                     bOK = True
+                Else
+                    bOK = False
                 End If
             End If
 
@@ -381,6 +383,8 @@ Public Class clsDebtor
                 typDebtor.OperationalAddressID = clsAddress.SaveAddress(typDebtor.OperationalAddress, typConnection)
                 If typDebtor.OperationalAddressID > -1 Then
                     bOK = True
+                Else
+                    bOK = False
                 End If
             End If
 

@@ -408,4 +408,15 @@ Public Class WarehouseTests
         Assert.Equal({"1.5", "A-B"}, {drOut("Rate"), drOut("Name")})
     End Sub
 
+    <Fact>
+    Public Sub ADebtorWhoseOperationalAddressIsNotSavedIsNotInserted()
+        ' The database refuses a second address in the same suburb, as it may refuse any insert.
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("CREATE UNIQUE INDEX [IX_Address_Suburb] ON [Address] ([Suburb])"))
+        Dim typDebtor As New cls_Debtor With {.DebtorNo = "CUST2", .DebtorName = "Customer Two",
+            .PostalAddress = New cls_Address With {.Address = "PO Box 1", .Suburb = "Springfield"},
+            .OperationalAddress = New cls_Address With {.Address = "2 Main Street", .Suburb = "Springfield"}}
+        Assert.False(DBStructure.clsDebtor.InsertDebtor(typDebtor, gtypConnection))
+        Assert.Equal({0L, 0L}, {CLng(Scalar("SELECT COUNT(*) FROM [Debtor] WHERE [DebtorNo] = 'CUST2'")), CLng(Scalar("SELECT COUNT(*) FROM [Address]"))})
+    End Sub
+
 End Class
