@@ -225,7 +225,12 @@ Partial Public Class clsImport
 
                         Dim mapFirstPricingMainCode As List(Of TemplateMap) = _TemplateMaps.ToList
                         For Each theMap As TemplateMap In mapFirstPricingMainCode
-                            blnLoadData = False
+                            ' A map that links the main pricing code leaves it to the extra-charge loop below,
+                            ' which adds it only where the link's restrictive filter matches the row.
+                            If theMap.Pricing IsNot Nothing AndAlso theMap.Pricing.ExtraChargeLinks IsNot Nothing AndAlso
+                                theMap.Pricing.ExtraChargeLinks.Any(Function(x) x.PricingCodeID = sMainPCodeID) Then
+                                blnLoadData = False
+                            End If
                         Next
                     End If
                     If blnLoadData = True Then
