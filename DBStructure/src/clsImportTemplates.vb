@@ -319,12 +319,11 @@ GP_EXIT:
             Dim tmMap As New clsImport.TemplateMap.FieldMap
             Dim bFieldMapExists As Boolean = False
 
-            Dim sIncomingValue As String = ""
+            ' The map is found by the cell value, upper-cased as the dictionary keys are.
+            Dim sIncomingValue As String = drImportRow(typField.InColumnName).ToString.ToUpper
             Dim sParamName As String = ""
 
-            ' sIncomingValue receives the mapped code from this lookup, and that value is the
-            ' dictionary key used below.
-            Me.GetImportCellMappedValue(sFieldName, drImportRow, sIncomingValue)
+            Me.GetImportCellMappedValue(sFieldName, drImportRow, "")
 
             If Not typField.MapMatrix Is Nothing Then
                 If typField.MapMatrix.MapUsingParamName <> "" Then
