@@ -3701,7 +3701,7 @@ INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsImport_Pricing_2', 
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsImport_10', 'Fleet item %V1% is being edited by %V2%.')
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsImport_11', 'These fleet items are being edited and were left out: %V1%')
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsImport_9', 'The ledger location of %V1% fleet item(s) was changed: %V2%')
-INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsImport_14', 'Some of the templates columns are missing from the file.')
+INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsImport_14', 'Every column of the template is in the file.')
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsImport_26', 'The template has no columns that the file can fill.')
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsImport_15', 'Some values in the file are not in the system yet. Create them?')
 INSERT INTO [SysMessage] ([Name], [Description]) VALUES ('clsImport_20', 'There are no missing values to create.')

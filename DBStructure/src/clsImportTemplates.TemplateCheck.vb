@@ -87,7 +87,7 @@ Partial Public Class clsImport
     ''' </summary>
     Public Function CheckTemplate() As Boolean
         'This is the function that is called to check if you have everything.
-        'If it returns TRue it means you have not got everything matched up.
+        'If it returns True it means you have got everything matched up.
         'At this point we can tell the user what is missing from the template
 
         Dim bRet As Boolean = False
@@ -95,7 +95,7 @@ Partial Public Class clsImport
             Dim bAllFound As Boolean = False
             If CheckTemplateWithMessage(False, bAllFound) Then
                 If bAllFound Then
-                    'There is some missing stuff.
+                    'Everything is there.
                     'Tell the user
                     _typConnection.chlHandler.MLMsg_Handler("clsImport_14", MsgBoxStyle.Exclamation)
                     bRet = True
@@ -137,9 +137,9 @@ Partial Public Class clsImport
             End If
 
 
-            ' Cleared before the call because AllMappingTemplateSettingsFound only ever clears
-            ' this flag and never sets it.
-            bAbsolutelyEverythingFound = False
+            ' Set before the call because AllMappingTemplateSettingsFound only clears this flag,
+            ' for each missing optional column.
+            bAbsolutelyEverythingFound = True
             If AllMappingTemplateSettingsFound(bAbsolutelyEverythingFound, lstMismatchMappings) Then
                 'Need to be able to find at least something
                 bRet = True

@@ -463,9 +463,10 @@ Public Class FinanceTests
     End Sub
 
     <Fact>
-    Public Sub ImportTemplate_ValueMappingOfACell_IsRemoved()
+    Public Sub ImportTemplate_OfAFileWithAllItsColumns_ChecksComplete_AndAValueMappingOfACellIsRemoved()
         StartWithNewDatabase("FinanceImportMappingTest")
         Using typImport As DBStructure.clsImport = LoadProductFileWithItsTemplate()
+            Assert.True(typImport.CheckTemplate(), gchlHandler.GetMessageHistory())
             ' The user removes the mapping of the first row's unit "ctn" (to CARTON).
             Assert.True(CBool(typImport.RemoveColumnValueMapping("Unit", typImport.ImportedTable.Rows(0), True)), gchlHandler.GetMessageHistory())
         End Using
