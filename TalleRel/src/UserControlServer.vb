@@ -394,6 +394,10 @@ Friend Class UserControlServer
                             If UBound(aryRecord) < 1 Then
                                 Exit Sub
                             End If
+                            ' Only a logged-in client may force a session off: a super user any session, another user only its own.
+                            Dim wskTarget As Winsock.Winsock = Nothing
+                            If Not _dicConnections.ContainsKey(sckServer.SessionName) Then Exit Sub
+                            If Not sckServer.IsSuperUser AndAlso Not (_dicConnections.TryGetValue(aryRecord(0), wskTarget) AndAlso wskTarget.UserID = sckServer.UserID) Then Exit Sub
                             ForceLogoff(sckServer.SessionName, aryRecord(0), aryRecord(1))
                         End If
 

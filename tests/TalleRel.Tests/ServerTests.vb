@@ -198,6 +198,39 @@ Public Class ServerTests
     End Sub
 
     <Fact>
+    Public Sub UserControlServerForcesASessionOffOnlyForALoggedInUser()
+        Mod_Global._IniFileProcessor.LoadIniFile(Mod_Global.ServerInfo.IniFileInfo, True, False)
+        Mod_Global.ucsServer.IPAddress = Mod_Global.ServerInfo.IniFileInfo.ServerIP
+        Mod_Global.ucsServer.PortNo = Mod_Global.ServerInfo.IniFileInfo.UserControlServerPort
+        Assert.True(Mod_Global.ucsServer.StartServer())
+        Try
+            Dim sUser As String = "admin", sPassword As String = "admin"
+            Mod_Global.gEncryption.Encrypt(sUser)
+            Mod_Global.gEncryption.Encrypt(sPassword)
+            Dim sLogin As String = CInt(Winsock.Winsock_Command.SendLoginDetails) & Chr(29) & String.Join(Chr(30), sUser, sPassword, "1.0", "PC-1", "MAIN")
+            Using tcpFirst As New TcpClient("127.0.0.1", cUserControlPort), tcpSecond As New TcpClient("127.0.0.1", cUserControlPort)
+                Dim sSessionName As String = Exchange(tcpFirst.GetStream(), sLogin).Split(Chr(29))(1)
+                Dim sCountSession As String = "SELECT * FROM [LoggedInUser] WHERE [SessionName] = '" & sSessionName & "'"
+                Assert.True(WaitFor(Function() RowCount(sCountSession) = 1))
+                Dim sForceLogoff As String = CInt(Winsock.Winsock_Command.ForceLogoff) & Chr(29) & sSessionName & Chr(30) & "PC-2"
+
+                ' Not logged in: the request is dropped (the licence count that follows on the same connection answers after it).
+                Dim bytForceLogoff() As Byte = Encoding.UTF8.GetBytes(sForceLogoff & Chr(4))
+                tcpSecond.GetStream().Write(bytForceLogoff, 0, bytForceLogoff.Length)
+                Exchange(tcpSecond.GetStream(), CInt(Winsock.Winsock_Command.GetLicensesInUse) & Chr(29))
+                Assert.Equal(1, RowCount(sCountSession))
+
+                ' Logged in as the super user, the same request forces the first session off.
+                Exchange(tcpSecond.GetStream(), sLogin)
+                tcpSecond.GetStream().Write(bytForceLogoff, 0, bytForceLogoff.Length)
+                Assert.True(WaitFor(Function() RowCount(sCountSession) = 0))
+            End Using
+        Finally
+            Mod_Global.ucsServer.StopServer()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ServerTasksProcessAQueueEntryAndRemoveIt()
         Dim dbcMain As DBConnector.SQLServer = MainDatabase()
         Assert.True(dbcMain.ExecSQL("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [NumberAttempts], [SuspendedFlag], [CurrentlyProcessing], [UserID]) VALUES (" &
