@@ -362,7 +362,7 @@ Friend Class UserControlServer
                                             End If
                                         End If
 
-                                        .Send(Winsock.Winsock_Command.SuccessfulFastLogin & sckServer.EndOfCommand & sckServer.SessionName)
+                                        .Send(Winsock.Winsock_Command.SuccessfulFastLogin & sckServer.EndOfCommand & sckServer.SessionName & sckServer.EOT)
 
 
                                         Dim typLogin As New cls_LoggedInUser
@@ -378,7 +378,7 @@ Friend Class UserControlServer
 
                                         Call clsLoggedInUser.CreateUserLoginLog(typLogin, sckServer.DatabaseNo)
 
-                                        .Send(Winsock.Winsock_Command.SuccessfulFastLogin & sckServer.EndOfCommand & sckServer.SessionName)
+                                        .Send(Winsock.Winsock_Command.SuccessfulFastLogin & sckServer.EndOfCommand & sckServer.SessionName & sckServer.EOT)
                                     End With
                                 End If
                             Else

@@ -231,6 +231,26 @@ Public Class ServerTests
     End Sub
 
     <Fact>
+    Public Sub UserControlServerAnswersAFastLoginWithItsSession()
+        Mod_Global._IniFileProcessor.LoadIniFile(Mod_Global.ServerInfo.IniFileInfo, True, False)
+        Mod_Global.ucsServer.IPAddress = Mod_Global.ServerInfo.IniFileInfo.ServerIP
+        Mod_Global.ucsServer.PortNo = Mod_Global.ServerInfo.IniFileInfo.UserControlServerPort
+        Assert.True(Mod_Global.ucsServer.StartServer())
+        Try
+            Dim sUser As String = "admin", sPassword As String = "admin"
+            Mod_Global.gEncryption.Encrypt(sUser)
+            Mod_Global.gEncryption.Encrypt(sPassword)
+            Using tcpClient As New TcpClient("127.0.0.1", cUserControlPort)
+                Dim aryAnswer() As String = Exchange(tcpClient.GetStream(), CInt(Winsock.Winsock_Command.SendLoginDetailsSuppressMaxUserAlert) & Chr(29) & String.Join(Chr(30), sUser, sPassword, "1.0", "PC-1", "MAIN")).Split(Chr(29))
+                Assert.Equal(CStr(CInt(Winsock.Winsock_Command.SuccessfulFastLogin)), aryAnswer(0))
+                Assert.StartsWith(cServerName & ":", aryAnswer(1))
+            End Using
+        Finally
+            Mod_Global.ucsServer.StopServer()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ServerTasksProcessAQueueEntryAndRemoveIt()
         Dim dbcMain As DBConnector.SQLServer = MainDatabase()
         Assert.True(dbcMain.ExecSQL("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [NumberAttempts], [SuspendedFlag], [CurrentlyProcessing], [UserID]) VALUES (" &
