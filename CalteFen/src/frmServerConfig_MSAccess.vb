@@ -89,8 +89,8 @@ Public Class frmServerConfig_MSAccess
 
                 If _IncludeLanguage = True Then
                     ' SelectedIndex is a position in the sorted list, and it is -1 when nothing is
-                    ' selected.
-                    .SystemDefaultLanguageID = Me.cmbDefaultLanguage.SelectedIndex
+                    ' selected: then the ID loaded from Server.dat (or the default 1) is kept.
+                    If Me.cmbDefaultLanguage.SelectedIndex >= 0 Then .SystemDefaultLanguageID = Me.cmbDefaultLanguage.SelectedIndex
                 Else
                     ' With the language group hidden, 1 is saved, the same value
                     ' SetIniFileDefaultValue uses.

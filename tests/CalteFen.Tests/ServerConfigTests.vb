@@ -130,4 +130,20 @@ Public Class ServerConfigTests
         Assert.Equal("CMD9", LoadIni().ServerName)
     End Sub
 
+    <Fact>
+    Public Sub MSAccess_LanguageShownAndNoneChosen_SavesTheDefaultLanguage()
+        Dim fdrDriver As New FormDriver
+        Dim frmConfig As New frmServerConfig_MSAccess
+        ' As the INCLUDELANGUAGE=1 switch on the tool's command line sets it.
+        GetType(frmServerConfig_MSAccess).GetField("_IncludeLanguage", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(frmConfig, True)
+        FormDriver.Shown(frmConfig)
+        FormDriver.SetText(frmConfig, "txtDatabaseName", "/srv/data/LANTAVIA.mdb")
+        fdrDriver.Click(frmConfig, "btnSave", fdrDriver.CloseBox)
+        Assert.Contains("Server Information has been saved.", fdrDriver.Messages)
+
+        Dim sIniFile As String = File.ReadAllText(Path.Combine(_sFolder, "Server.dat"))
+        Assert.True(New CommonLibrary.Encryption("CommonLibrary.Encryption").Decrypt(sIniFile))
+        Assert.Contains("SYSTEMDEFAULTLANGUAGEID=1" & vbCrLf, sIniFile)
+    End Sub
+
 End Class
