@@ -355,7 +355,7 @@ Public Class clsUser
         '   Routine:             ValidateUser
         '   Description:         Validates the User entries.
         '                        Returns False if...
-        '                        - Password is blank
+        '                        - Password is blank (neither it nor its hash is given)
         '                        - Username is blank
         '                               
         '   Parameters:          typUser: the User to be validated
@@ -364,7 +364,7 @@ Public Class clsUser
 
         Try
 
-            If typUser.Password = "" Then
+            If typUser.Password = "" AndAlso typUser.PasswordHash = "" Then
                 gchlHandler.MLMsg_Handler("frmUser_4", Microsoft.VisualBasic.MsgBoxStyle.Exclamation)
                 Return False
             End If

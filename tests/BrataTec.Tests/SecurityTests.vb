@@ -384,6 +384,23 @@ Public Class SecurityTests
         Assert.True(Ctl(frmUser, "chkSuperUser").Checked)
     End Sub
 
+    <Fact>
+    Public Sub User_AddedWithThePreferenceNotToStorePasswords_LogsInAndNoPasswordIsStored()
+        ' As an admin sets it in Client Preferences, group USER.
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("UPDATE [ClientPreferences] SET [DefaultID] = (SELECT [ID] FROM [Param] WHERE [Param] = 'YESNO' AND [Code] = 'Yes') WHERE [FieldName] = 'DO_NOT_POPULATE_PASSWORD'"))
+        DBStructure.clsDefaultValueVar.ResetGroup(gtypConnection, "USER")
+        Dim frmUser As Form = Open("mnuadduser")
+        Ctl(frmUser, "txtUsername").Text = "jsmith"
+        Ctl(frmUser, "txtPassword").Text = "pass1234"
+        Ctl(frmUser, "txtConfPassword").Text = "pass1234"
+        Ctl(frmUser, "txtCountry").Text = "AU"
+        Ctl(frmUser, "txtCountry").LookupCode(False)
+        Ctl(frmUser, "btnSave").PerformClick()
+        Assert.Equal("", gchlHandler.GetMessageHistory())
+        Assert.Equal("", Scalar("SELECT ISNULL([Password], '') FROM [User] WHERE [Username] = 'jsmith'"))
+        Restart("jsmith", "pass1234")
+    End Sub
+
     ''' <summary>Types sText into the cell under the header sHeader in row iRow of a grid, as a user does.</summary>
     Private Shared Sub TypeInCell(ByVal ctlGrid As Control, ByVal iRow As Integer, ByVal sHeader As String, ByVal sText As String)
         Dim dgvGrid As DataGridView = ctlGrid.Controls.OfType(Of DataGridView).Single
