@@ -151,7 +151,7 @@ Public Class clsDebtorJournalDistribution
     ''' <summary>
     ''' Builds the list query for a journal. With bExcludeTradeDebtor set, it also removes the
     ''' trade-debtor line, the customer-group line and the rounding line, and flips the sign of
-    ''' Amount.
+    ''' Amount and ForeignAmount.
     ''' </summary>
     Public Shared Function GetSQL_FMS_DebtorJournalDist(typDebtorJournal As cls_FMS_DebtorJournal, bExcludeTradeDebtor As Boolean, gcsiClient As Object, typConnection As IConnectionVars) As String
         Dim strSQL As String = ""
@@ -218,13 +218,11 @@ Public Class clsDebtorJournalDistribution
                 strSQL = strSQL & ", [FMS_DebtorJournalDist].[Description] "
                 If bExcludeTradeDebtor = True Then
                     strSQL = strSQL & ", [FMS_DebtorJournalDist].[Amount] * -1 AS [Amount] "
+                    strSQL = strSQL & ", ( [FMS_DebtorJournalDist].ForeignAmount * -1) AS ForeignAmount "
                 Else
                     strSQL = strSQL & ", [FMS_DebtorJournalDist].[Amount] "
+                    strSQL = strSQL & ", [FMS_DebtorJournalDist].ForeignAmount "
                 End If
-                ' ForeignAmount is negated in both modes, but Amount only when
-                ' bExcludeTradeDebtor is set. A stored line of 100 / 80 comes back as -100 /
-                ' -80 when excluding and 100 / -80 otherwise.
-                strSQL = strSQL & ", ( [FMS_DebtorJournalDist].ForeignAmount * -1) AS ForeignAmount "
                 strSQL = strSQL & ", [FMS_DebtorJournalDist].CurrencyID "
                 strSQL = strSQL & ", [FMS_GL_Account].[GL_AccountNo] AS [GL_AcctNo] "
                 strSQL = strSQL & ", " & clsCommonFunctions.GetSQL_MLField(typConnection, "Code", "FMS_GL_Location", "FMS_GL_Location_ML", "GL_Location")

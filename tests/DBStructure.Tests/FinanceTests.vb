@@ -510,4 +510,18 @@ Public Class FinanceTests
         End With
     End Function
 
+    <Fact>
+    Public Sub DebtorJournal_LinesLoadedAndSavedBackUnchanged_KeepTheirForeignAmount()
+        StartWithNewDatabase("FinanceDebtorJournalDistTest")
+        Dim typJournal As New cls_FMS_DebtorJournal With {.DebtorID = AddDebtor("C600", "Bay Freight"), .JournalDate = #12/16/2026#, .Amount = -100, .Reference = "Refund",
+            .StatusID = DBStructure.clsJournalStatus.JournalStatusID(eJournalStatus.Entered, gtypConnection),
+            .JournalDistributions = {New cls_FMS_DebtorJournalDist With {.GL_AccountID = 2, .GL_LocationID = 1, .Amount = 100, .ForeignAmount = 80}}}
+        Assert.True(DBStructure.clsDebtorJournal.InsertFMS_DebtorJournal(typJournal, gtypConnection), gchlHandler.GetMessageHistory())
+
+        ' The journal's lines loaded through the distribution view and saved again untouched.
+        DBStructure.clsDebtorJournalDistribution.PopulateDistributions(typJournal, DBStructure.clsDebtorJournalDistribution.GetGLDistributions(typJournal, False, Nothing, gtypConnection), gtypConnection)
+        Assert.True(DBStructure.clsDebtorJournal.UpdateFMS_DebtorJournal(typJournal, gtypConnection), gchlHandler.GetMessageHistory())
+        Assert.Equal({"100|80"}, ReadLines("SELECT [Amount], [ForeignAmount] FROM [FMS_DebtorJournalDist]"))
+    End Sub
+
 End Class
