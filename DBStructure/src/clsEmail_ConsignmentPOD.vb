@@ -90,7 +90,7 @@ Public Class clsEmail_ConsignmentPOD
             typEmailLogLine.Sender = typEmailTemplate.Sender
 
             typEmailLogLine.CC = typEmailTemplate.CCEmail
-            typEmailLogLine.BCC = typEmailLogLine.BCC
+            typEmailLogLine.BCC = typEmailTemplate.BCCEmail
             typEmailLogLine.ReplyTo = typEmailTemplate.ReplyTo
             typEmailLogLine.RefNo = typConsignment.Consignment_Number
 

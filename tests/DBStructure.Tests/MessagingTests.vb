@@ -440,6 +440,23 @@ Public Class MessagingTests
         Assert.Contains("Q100", File.ReadAllText(sFolder & "Quote_Q100.pdf"))
     End Sub
 
+    <Fact>
+    Public Sub PodEmail_CarriesTheBlindCopiesOfItsTemplate()
+        Dim lConsignmentID As Long = Insert("INSERT INTO [TMS_Consignment] ([Consignment_Number], [DebtorID]) VALUES ('CN1', @Debtor)", New Hashtable From {{"@Debtor", _lDebtorID}})
+        Insert("UPDATE [Email] SET [IsDefault] = 1 WHERE [EmailAddress] = 'accounts@harbour.example'")
+        AddMailTemplate(EnumEmailAndExportType.ConsignmentPOD, "Delivered", "POD.pdf")
+
+        Assert.True(DBStructure.clsEmail_ConsignmentPOD.CreateEmail(New LANTAVIA.Entities.cls_EmailLogLines With {.RefID = lConsignmentID}, gtypConnection), gchlHandler.GetMessageHistory())
+        Assert.Equal({"archive@example.com"}, ReadLines("SELECT [BCC] FROM [EmailLogLines]"))
+    End Sub
+
+    ''' <summary>The mailing type's list row and its active e-mail template, with a blind copy to the archive.</summary>
+    Private Shared Sub AddMailTemplate(ByVal eType As EnumEmailAndExportType, ByVal sSubject As String, ByVal sFilename As String)
+        Dim lTypeID As Long = Insert("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('EXPORT_MAILING_TYPE', @Code, @Code, @Type)", New Hashtable From {{"@Code", eType.ToString}, {"@Type", CInt(eType)}})
+        Insert("INSERT INTO [EmailDocumentTemplate] ([TemplateForID], [TemplateName], [Active], [Sender], [BCC], [Subject], [Filename], [TemplateContent_HTML]) VALUES (@Type, @Code, 1, 'office@example.com', 'archive@example.com', @Subject, @File, @Body)",
+               New Hashtable From {{"@Type", lTypeID}, {"@Code", eType.ToString}, {"@Subject", sSubject}, {"@File", sFilename}, {"@Body", Text.Encoding.UTF8.GetBytes("<p>Attached</p>")}})
+    End Sub
+
     ''' <summary>
     ''' The form screens' rows for a report item: the item, its form (a table data source over the
     ''' data wizard's view, in the report stand-in's layout) and its format, to a PDF file.
