@@ -69,7 +69,7 @@ Public Class clsEmail_Consignment
                     .Sender = typEmailTemplate.Sender
                 End If
                 .CC = typEmailTemplate.CCEmail
-                .BCC = typEmailLogLine.BCC
+                .BCC = typEmailTemplate.BCCEmail
                 .ReplyTo = typEmailTemplate.ReplyTo
                 .Subject = typEmailTemplate.Subject
                 .Subject = Replace(.Subject, "<<CONSIGNMENTNO>>", typConsignment.Consignment_Number)

@@ -447,7 +447,9 @@ Public Class MessagingTests
         AddMailTemplate(EnumEmailAndExportType.ConsignmentPOD, "Delivered", "POD.pdf")
 
         Assert.True(DBStructure.clsEmail_ConsignmentPOD.CreateEmail(New LANTAVIA.Entities.cls_EmailLogLines With {.RefID = lConsignmentID}, gtypConnection), gchlHandler.GetMessageHistory())
-        Assert.Equal({"archive@example.com"}, ReadLines("SELECT [BCC] FROM [EmailLogLines]"))
+        ' The consignment's own e-mail of the POD type, from the same template.
+        Assert.True(DBStructure.clsEmail_Consignment.CreateEmail(New LANTAVIA.Entities.cls_EmailLogLines With {.RefID = lConsignmentID, .NumField1 = EnumConsignmentEmailType.POD}, gtypConnection), gchlHandler.GetMessageHistory())
+        Assert.Equal({"archive@example.com", "archive@example.com"}, ReadLines("SELECT [BCC] FROM [EmailLogLines] ORDER BY [ID]"))
     End Sub
 
     ''' <summary>The mailing type's list row and its active e-mail template, with a blind copy to the archive.</summary>
