@@ -217,6 +217,7 @@ Public Class clsEmail_ConsignmentAuditLog
             Dim sSenderEmailAddress As String = ""
 
             hshValues.Clear()
+            hshValues.Add("<<REFNO>>", sRefNo)
 
             Dim typDepot As LANTAVIA.Entities.cls_TMS_Depot = clsTMS_Depot.GetTMS_Depot(lDepotID, typConnection)
             sSenderEmailAddress = clsEmail.GetEmail(LANTAVIA.Enums.ReferenceType.eDepot,

@@ -452,6 +452,18 @@ Public Class MessagingTests
         Assert.Equal({"archive@example.com", "archive@example.com"}, ReadLines("SELECT [BCC] FROM [EmailLogLines] ORDER BY [ID]"))
     End Sub
 
+    <Fact>
+    Public Sub AuditLogEmail_FillsItsReferenceNumberIntoTheSubjectAndFileName()
+        ' A manifest queue entry (7) scanned at a depot that has an address to mail.
+        Dim lDepotID As Long = Insert("INSERT INTO [TMS_Depot] ([Code], [Name]) VALUES ('D01', 'North')")
+        Insert("INSERT INTO [Email] ([EmailTypeID], [ReferenceID], [ReferenceType], [EmailAddress]) VALUES (0, @Depot, @Type, 'north@depot.example')", New Hashtable From {{"@Depot", lDepotID}, {"@Type", CInt(ReferenceType.DEPOT)}})
+        Insert("INSERT INTO [BarcodeScanLog] ([ManifestQueueID], [DepotID]) VALUES (7, @Depot)", New Hashtable From {{"@Depot", lDepotID}})
+        AddMailTemplate(EnumEmailAndExportType.eConsignmentAuditLog_NonUse, "Audit log <<REFNO>> of <<DEPOTCODE>>", "AuditLog_<<REFNO>>.pdf")
+
+        Assert.True(DBStructure.clsEmail_ConsignmentAuditLog.CreateEmail(New LANTAVIA.Entities.cls_EmailLogLines With {.RefID = 7, .RefNo = "7"}, gtypConnection), gchlHandler.GetMessageHistory())
+        Assert.Equal({"Audit log 7 of D01|AuditLog_7.pdf"}, ReadLines("SELECT [Subject], [TextField3] FROM [EmailLogLines]"))
+    End Sub
+
     ''' <summary>The mailing type's list row and its active e-mail template, with a blind copy to the archive.</summary>
     Private Shared Sub AddMailTemplate(ByVal eType As EnumEmailAndExportType, ByVal sSubject As String, ByVal sFilename As String)
         Dim lTypeID As Long = Insert("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('EXPORT_MAILING_TYPE', @Code, @Code, @Type)", New Hashtable From {{"@Code", eType.ToString}, {"@Type", CInt(eType)}})
