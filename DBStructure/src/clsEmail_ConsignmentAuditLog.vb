@@ -236,8 +236,7 @@ Public Class clsEmail_ConsignmentAuditLog
                     .Sender = typEmailTemplate.Sender
                 End If
                 .CC = typEmailTemplate.CCEmail
-                ' BCC is kept from the incoming line rather than taken from the template.
-                .BCC = typEmailLogLine.BCC
+                .BCC = typEmailTemplate.BCCEmail
                 .ReplyTo = typEmailTemplate.ReplyTo
                 .RefNo = sRefNo
                 ' Status and group status both start as eATD.

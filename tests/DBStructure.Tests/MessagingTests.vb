@@ -453,7 +453,7 @@ Public Class MessagingTests
     End Sub
 
     <Fact>
-    Public Sub AuditLogEmail_FillsItsReferenceNumberIntoTheSubjectAndFileName()
+    Public Sub AuditLogEmail_FillsItsReferenceNumberIntoTheSubjectAndFileName_AndCarriesTheBlindCopies()
         ' A manifest queue entry (7) scanned at a depot that has an address to mail.
         Dim lDepotID As Long = Insert("INSERT INTO [TMS_Depot] ([Code], [Name]) VALUES ('D01', 'North')")
         Insert("INSERT INTO [Email] ([EmailTypeID], [ReferenceID], [ReferenceType], [EmailAddress]) VALUES (0, @Depot, @Type, 'north@depot.example')", New Hashtable From {{"@Depot", lDepotID}, {"@Type", CInt(ReferenceType.DEPOT)}})
@@ -461,7 +461,7 @@ Public Class MessagingTests
         AddMailTemplate(EnumEmailAndExportType.eConsignmentAuditLog_NonUse, "Audit log <<REFNO>> of <<DEPOTCODE>>", "AuditLog_<<REFNO>>.pdf")
 
         Assert.True(DBStructure.clsEmail_ConsignmentAuditLog.CreateEmail(New LANTAVIA.Entities.cls_EmailLogLines With {.RefID = 7, .RefNo = "7"}, gtypConnection), gchlHandler.GetMessageHistory())
-        Assert.Equal({"Audit log 7 of D01|AuditLog_7.pdf"}, ReadLines("SELECT [Subject], [TextField3] FROM [EmailLogLines]"))
+        Assert.Equal({"Audit log 7 of D01|AuditLog_7.pdf|archive@example.com"}, ReadLines("SELECT [Subject], [TextField3], [BCC] FROM [EmailLogLines]"))
     End Sub
 
     ''' <summary>The mailing type's list row and its active e-mail template, with a blind copy to the archive.</summary>
