@@ -463,54 +463,6 @@ Public Class FinanceTests
     End Sub
 
     <Fact>
-    Public Sub ImportTemplate_OfAFileWithAllItsColumns_ChecksComplete_AndAValueMappingOfACellIsRemoved()
-        StartWithNewDatabase("FinanceImportMappingTest")
-        Using typImport As DBStructure.clsImport = LoadProductFileWithItsTemplate()
-            Assert.True(typImport.CheckTemplate(), gchlHandler.GetMessageHistory())
-            ' The user removes the mapping of the first row's unit "ctn" (to CARTON).
-            Assert.True(CBool(typImport.RemoveColumnValueMapping("Unit", typImport.ImportedTable.Rows(0), True)), gchlHandler.GetMessageHistory())
-        End Using
-        Assert.Equal(0L, CLng(Scalar("SELECT COUNT(*) FROM [Param] WHERE [Param] = 'IMPORT_MAP_UOM'")))
-    End Sub
-
-    ''' <summary>
-    ''' A two-line product file read with its import template, as the import screen reads one: the
-    ''' template's columns Product Code, Description and Unit, the units mapped by the list
-    ''' IMPORT_MAP_UOM ("ctn" to the unit CARTON).
-    ''' </summary>
-    Private Shared Function LoadProductFileWithItsTemplate() As DBStructure.clsImport
-        With gtypConnection.dbcConnector
-            Dim sParam As String = "INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [NumField3], [NumField10], [TextField1], [TextField2], [TextField3], [TextField4], [TextField5], [FlagField1], [FlagField2]) " &
-                                   "VALUES (@Param, @Code, @Code, @NumField1, @NumField2, @NumField3, @NumField10, @TextField1, '', @TextField3, '', '', 0, 0)"
-            Dim fnParam As Func(Of String, String, Long, Long, Long, Integer, String, Long) =
-                Function(sList, sCode, lNum1, lNum2, lNum3, iNum10, sText)
-                    Assert.True(.ExecSQL(sParam, New Hashtable From {{"@Param", sList}, {"@Code", sCode}, {"@NumField1", lNum1}, {"@NumField2", lNum2}, {"@NumField3", lNum3}, {"@NumField10", iNum10},
-                                                                      {"@TextField1", If(sList = "IMPORT_TEMPLATE_FIELDS", sText, "")}, {"@TextField3", If(sList = "IMPORT_TEMPLATE_FIELDS", "", sText)}}))
-                    Return .Identity
-                End Function
-            Dim lStringID As Long = fnParam("DATA_TYPE", "STRING", enumDataType.String, 0, 0, 0, "")
-            Dim lNumberID As Long = fnParam("DATA_TYPE", "NUMBER", enumDataType.Number, 0, 0, 0, "")
-            Dim lCodeTypeID As Long = fnParam("IMPORT_TEMPLATE_COLUMN_TYPE", "PRODUCT_CODE", DBStructure.enumImportTemplateColumnType.ProductCode, lNumberID, 0, 0, "ProductID")
-            Dim lDescriptionTypeID As Long = fnParam("IMPORT_TEMPLATE_COLUMN_TYPE", "PRODUCT_SHORT_DESC", DBStructure.enumImportTemplateColumnType.ProductShortDesc, lStringID, 0, 0, "")
-            Dim lDestinationID As Long = fnParam("IMPORT_GENERAL_DESTINATION_TYPE", "PRODUCT", 0, 0, 0, enumImportGenDestinationType.ProductData, "")
-            Dim lTemplateID As Long = fnParam("IMPORT_TEMPLATE_NAMES", "PRODUCTS", lDestinationID, 0, 0, 0, "")
-            Assert.True(.ExecSQL("INSERT INTO [ParamDescHeader] ([ParamName], [Description]) VALUES ('IMPORT_MAP_UOM', 'Units of the import files')"))
-            Dim lMapListID As Long = .Identity
-            fnParam("IMPORT_MAP_UOM", "ctn", fnParam("UNIT_OF_MEASURE", "CARTON", 0, 0, 0, 0, ""), 0, 0, 0, "")
-            fnParam("IMPORT_TEMPLATE_FIELDS", "Product code", lTemplateID, 0, lCodeTypeID, 0, "Product Code")
-            fnParam("IMPORT_TEMPLATE_FIELDS", "Description", lTemplateID, 0, lDescriptionTypeID, 0, "Description")
-            fnParam("IMPORT_TEMPLATE_FIELDS", "Unit", lTemplateID, lMapListID, 0, 0, "Unit")
-
-            Dim sFile As String = Path.Combine(Path.GetTempPath(), "products.csv")
-            File.WriteAllLines(sFile, {"Product Code,Description,Unit", "P100,Pallet wrap,ctn", "P200,Carton tape,ctn"})
-            Dim typImport As New DBStructure.clsImport(enumImportGenDestinationType.ProductData, gtypConnection) With {.TemplateID = lTemplateID}
-            Assert.True(typImport.LoadInputFile(sFile), gchlHandler.GetMessageHistory())
-            Assert.True(typImport.ProcessImportedTable(Nothing), gchlHandler.GetMessageHistory())
-            Return typImport
-        End With
-    End Function
-
-    <Fact>
     Public Sub DebtorJournal_LinesLoadedAndSavedBackUnchanged_KeepTheirForeignAmount()
         StartWithNewDatabase("FinanceDebtorJournalDistTest")
         Dim typJournal As New cls_FMS_DebtorJournal With {.DebtorID = AddDebtor("C600", "Bay Freight"), .JournalDate = #12/16/2026#, .Amount = -100, .Reference = "Refund",

@@ -309,9 +309,28 @@ Public Class MessagingTests
     <Fact>
     Public Sub ImportTemplate_IsSavedAndRunOnATwoLineProductFile()
         With gtypConnection.dbcConnector
-            ' The import set-up screens' rows (Param lists): the data types, the product code and
-            ' description column types (the code's match, a product ID, kept in the working column
-            ' ProductID), the product data destination, and the template: its name and two fields.
+            Dim lTemplateID As Long = AddProductImportTemplate(False)
+
+            Dim sFile As String = Path.Combine(NewFolder("Import"), "products.csv")
+            File.WriteAllText(sFile, "Product Code,Description" & vbCrLf & "P100,Pallet wrap" & vbCrLf & "P200,Carton tape" & vbCrLf)
+            Using typImport As New DBStructure.clsImport(enumImportGenDestinationType.ProductData, gtypConnection)
+                typImport.TemplateID = lTemplateID
+                Assert.True(typImport.LoadInputFile(sFile))
+                Assert.True(typImport.ProcessImportedTable(New LANTAVIAGrid.XtraDBGridView))
+                Assert.True(typImport.SaveImportedTable(True), gchlHandler.GetMessageHistory())
+            End Using
+            Assert.Equal({"P100 Pallet wrap", "P200 Carton tape"}, .GetDataSet("SELECT [Code], [ShortDescription] FROM [Product] ORDER BY [Code]").Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString & " " & r(1).ToString))
+        End With
+    End Sub
+
+    ''' <summary>
+    ''' The import set-up screens' rows (Param lists): the data types, the product code and
+    ''' description column types (the code's match, a product ID, kept in the working column
+    ''' ProductID), the product data destination, and the template: its name and two fields; with
+    ''' bWithMappedUnit, a third field Unit whose values the list IMPORT_MAP_UOM maps ("ctn" to CARTON).
+    ''' </summary>
+    Private Shared Function AddProductImportTemplate(ByVal bWithMappedUnit As Boolean) As Long
+        With gtypConnection.dbcConnector
             Dim sParam As String = "INSERT INTO [Param] ([Param], [Code], [Description], [NumField1], [NumField2], [NumField3], [NumField10], [TextField1], [TextField2], [TextField3], [TextField4], [TextField5], [FlagField1], [FlagField2]) " &
                                    "VALUES (@Param, @Code, @Code, @NumField1, @NumField2, @NumField3, @NumField10, @TextField1, '', @TextField3, '', '', 0, 0)"
             Dim fnParam As Func(Of String, String, Long, Long, Long, Integer, String, Long) =
@@ -328,17 +347,28 @@ Public Class MessagingTests
             Dim lTemplateID As Long = fnParam("IMPORT_TEMPLATE_NAMES", "PRODUCTS", lDestinationID, 0, 0, 0, "")
             fnParam("IMPORT_TEMPLATE_FIELDS", "Product code", lTemplateID, 0, lCodeTypeID, 0, "Product Code")
             fnParam("IMPORT_TEMPLATE_FIELDS", "Description", lTemplateID, 0, lDescriptionTypeID, 0, "Description")
-
-            Dim sFile As String = Path.Combine(NewFolder("Import"), "products.csv")
-            File.WriteAllText(sFile, "Product Code,Description" & vbCrLf & "P100,Pallet wrap" & vbCrLf & "P200,Carton tape" & vbCrLf)
-            Using typImport As New DBStructure.clsImport(enumImportGenDestinationType.ProductData, gtypConnection)
-                typImport.TemplateID = lTemplateID
-                Assert.True(typImport.LoadInputFile(sFile))
-                Assert.True(typImport.ProcessImportedTable(New LANTAVIAGrid.XtraDBGridView))
-                Assert.True(typImport.SaveImportedTable(True), gchlHandler.GetMessageHistory())
-            End Using
-            Assert.Equal({"P100 Pallet wrap", "P200 Carton tape"}, .GetDataSet("SELECT [Code], [ShortDescription] FROM [Product] ORDER BY [Code]").Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString & " " & r(1).ToString))
+            If bWithMappedUnit Then
+                Assert.True(.ExecSQL("INSERT INTO [ParamDescHeader] ([ParamName], [Description]) VALUES ('IMPORT_MAP_UOM', 'Units of the import files')"))
+                Dim lMapListID As Long = .Identity
+                fnParam("IMPORT_MAP_UOM", "ctn", fnParam("UNIT_OF_MEASURE", "CARTON", 0, 0, 0, 0, ""), 0, 0, 0, "")
+                fnParam("IMPORT_TEMPLATE_FIELDS", "Unit", lTemplateID, lMapListID, 0, 0, "Unit")
+            End If
+            Return lTemplateID
         End With
+    End Function
+
+    <Fact>
+    Public Sub ImportTemplate_OfAFileWithAllItsColumns_ChecksComplete_AndAValueMappingOfACellIsRemoved()
+        Dim sFile As String = Path.Combine(NewFolder("ImportMapped"), "products.csv")
+        File.WriteAllLines(sFile, {"Product Code,Description,Unit", "P100,Pallet wrap,ctn", "P200,Carton tape,ctn"})
+        Using typImport As New DBStructure.clsImport(enumImportGenDestinationType.ProductData, gtypConnection) With {.TemplateID = AddProductImportTemplate(True)}
+            Assert.True(typImport.LoadInputFile(sFile), gchlHandler.GetMessageHistory())
+            Assert.True(typImport.ProcessImportedTable(Nothing), gchlHandler.GetMessageHistory())
+            Assert.True(typImport.CheckTemplate(), gchlHandler.GetMessageHistory())
+            ' The user removes the mapping of the first row's unit "ctn" (to CARTON).
+            Assert.True(CBool(typImport.RemoveColumnValueMapping("Unit", typImport.ImportedTable.Rows(0), True)), gchlHandler.GetMessageHistory())
+        End Using
+        Assert.Equal(0L, CLng(Scalar("SELECT COUNT(*) FROM [Param] WHERE [Param] = 'IMPORT_MAP_UOM'")))
     End Sub
 
     <Fact>
