@@ -323,8 +323,6 @@ GP_EXIT:
             Dim sIncomingValue As String = drImportRow(typField.InColumnName).ToString.ToUpper
             Dim sParamName As String = ""
 
-            Me.GetImportCellMappedValue(sFieldName, drImportRow, "")
-
             If Not typField.MapMatrix Is Nothing Then
                 If typField.MapMatrix.MapUsingParamName <> "" Then
                     If typField.MapMatrix.FieldMapsDict.ContainsKey(sIncomingValue) Then
