@@ -487,4 +487,20 @@ Public Class ManufacturingTests
         Assert.Equal({"B1 5"}, typJob.CompletionPartsUsed.Select(Function(p) p.SerialBatch & " " & p.UsedQty.ToString(Globalization.CultureInfo.InvariantCulture)))
     End Sub
 
+    <Fact>
+    Public Sub JobNegativeStock_Fixed_TakesEachLineOffTheProductsTotal()
+        Dim lChair As Long = AddProduct("CHAIR", True)
+        Dim lLeg As Long = AddProduct("LEG", False)
+        Dim lJob As Long = Insert("INSERT INTO [MFG_Job] ([JobNumber], [ProductID], [Quantity]) VALUES ('J1', @ProductID, 1)", New Hashtable From {{"@ProductID", lChair}})
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("UPDATE [MFG_Job] SET [TopMostJobID] = [ID]"))
+        ' Legs: 2 on the job and two lines giving back 4 and 8, 10 short in all.
+        For Each decQty As Decimal In {2D, -4D, -8D}
+            Insert("INSERT INTO [MFG_JobProcess] ([JobID], [ProductID], [Quantity], [SOHQuantity]) VALUES (@JobID, @ProductID, @Qty, @Qty)", New Hashtable From {{"@JobID", lJob}, {"@ProductID", lLeg}, {"@Qty", decQty}})
+        Next
+
+        ' Fixing takes the 4 line off the total and leaves 2 on the 8 line, so the legs come to 0.
+        Assert.Equal(0L, New DBStructure.clsMFGJob(gtypConnection).MFGJobNegativeStock(lJob, True, False))
+        Assert.Equal({2D, 0D, -2D}, gtypConnection.dbcConnector.GetDataSet("SELECT [Quantity] FROM [MFG_JobProcess] ORDER BY [ID]").Tables(0).Rows.Cast(Of DataRow).Select(Function(r) CDec(r(0))))
+    End Sub
+
 End Class
