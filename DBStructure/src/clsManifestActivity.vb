@@ -43,6 +43,7 @@ Public Class clsManifestActivity
 
         Try
             Dim bResult As Boolean = typConnection.dbcConnector.BeginTransaction
+            Dim lManifestActivityID As Long = typManifestActivity.ID
 
             If bResult = False Then
                 Exit Function
@@ -66,8 +67,9 @@ Public Class clsManifestActivity
             End If
 
             ' Also catches a failed commit, so any failed step rolls back everything done in this
-            ' transaction.
+            ' transaction, and a new activity gets back the ID it came with, as its row is gone.
             If bResult = False Then
+                typManifestActivity.ID = lManifestActivityID
                 typConnection.dbcConnector.RollbackTransaction()
                 typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, exception:=typConnection.dbcConnector.GetErrorException, eMsgBoxStyle:=MsgBoxStyle.Critical)
             End If
