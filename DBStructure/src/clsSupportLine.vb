@@ -250,19 +250,25 @@ Public Class clsSupportLine
     ''' <summary>
     ''' Replaces the note's whole set of lines. It deletes every line of the note, then inserts each
     ''' element of SupportLines in array order. The delete and each insert are separate
-    ''' ExecTransaction calls, and the loop stops at the first insert that returns False, so later
-    ''' lines are not attempted.
+    ''' ExecTransaction calls in one transaction (the caller's, or one opened here), and the loop
+    ''' stops at the first insert that returns False, so a failure keeps the stored lines.
     ''' </summary>
     Public Shared Function SaveSupportLines(ByVal typSupportNote As cls_Support_Notes, ByVal typConnection As IConnectionVars) As Boolean
         'Deletes all existing Support Lines of this Support Note
         Dim sSQL As String = ""
         Dim n As Integer
         Dim blnResult As Boolean
+        Dim blnTxnLocal As Boolean = False
         Try
             sSQL = GetSQL_Delete_SupportLine(typSupportNote.ID, typConnection)
+            If Not typConnection.dbcConnector.IsInTransaction Then
+                blnTxnLocal = typConnection.dbcConnector.BeginTransaction()
+                If blnTxnLocal = False Then Return False
+            End If
             blnResult = typConnection.dbcConnector.ExecTransaction(sSQL)
             ' If the delete fails, no line is inserted and False goes back without a call to the
             ' handler here.
+            If blnResult = False AndAlso blnTxnLocal Then typConnection.dbcConnector.RollbackTransaction()
             If blnResult = False Then Return False
             'Loops through all the array of Support Lines attached to this Support Note
             For n = 0 To typSupportNote.SupportLines.Length - 1
@@ -276,7 +282,12 @@ Public Class clsSupportLine
                     Exit For
                 End If
             Next
+            If blnTxnLocal Then
+                If blnResult Then blnResult = typConnection.dbcConnector.CommitTransaction()
+                If blnResult = False Then typConnection.dbcConnector.RollbackTransaction()
+            End If
         Catch ex As Exception
+            If blnTxnLocal Then typConnection.dbcConnector.RollbackTransaction()
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod().Name, ex, MsgBoxStyle.Critical)
             Return False
         End Try
