@@ -666,8 +666,8 @@ Public Class clsTelephone
 
 	''' <summary>
 	''' Returns False when the combo box or the array is Nothing; the combo box is cleared
-	''' before the array is checked. When several rows have IsDefault = 1, the last one sets the
-	''' text.
+	''' before the array is checked. When several listed rows have IsDefault = 1, the last one
+	''' sets the text.
 	''' </summary>
 	Public Shared Function PopulateTelephoneToComboBox(ByRef typTelephoneArray() As cls_Telephone, ByRef cmbComboBox As StdComboBox, typConnection As IConnectionVars, Optional bIsTelephone As Boolean = True) As Boolean
 		Dim blnResult As Boolean = False
@@ -686,8 +686,10 @@ Public Class clsTelephone
 					Dim typTelephoneType = typConnection.prmParameters.GetParamClass("TELEPHONE_TYPE", .TelephoneTypeID)
 					If bIsTelephone AndAlso typTelephoneType.FlagField1 = 0 Then
 						cmbComboBox.Items.Add(.TelephoneNo)
-					Else
+					ElseIf Not bIsTelephone AndAlso typTelephoneType.FlagField1 = 1 Then
 						cmbComboBox.Items.Add(.TelephoneNo)
+					Else
+						Continue For
 					End If
 					If .IsDefault = YesNoType.Yes Then
 						cmbComboBox.Text = .TelephoneNo
@@ -719,8 +721,10 @@ Public Class clsTelephone
 					Dim typTelephoneType = typConnection.prmParameters.GetParamClass("TELEPHONE_TYPE", .TelephoneTypeID)
 					If bIsTelephone AndAlso typTelephoneType.FlagField1 = 0 Then
 						cmbComboBox.Items.Add(.TelephoneNo)
-					Else
+					ElseIf Not bIsTelephone AndAlso typTelephoneType.FlagField1 = 1 Then
 						cmbComboBox.Items.Add(.TelephoneNo)
+					Else
+						Continue For
 					End If
 					If .IsDefault = YesNoType.Yes Then
 						cmbComboBox.Text = .TelephoneNo

@@ -376,6 +376,22 @@ Public Class TransportTests
     End Sub
 
     <Fact>
+    Public Sub TelephoneCombo_ListsAndDefaultsToTheTelephoneOnly_AndAFaxCombo_ToTheFaxOnly()
+        StartOnNewDatabase("TransportTelephoneTest")
+        ' A default telephone and a default fax, as the telephone grid allows one of each.
+        Dim lTelephoneTypeID As Long = Insert("INSERT INTO [Param] ([Param], [Code], [Description], [FlagField1]) VALUES ('TELEPHONE_TYPE', 'PH', 'Telephone', 0)")
+        Dim lFaxTypeID As Long = Insert("INSERT INTO [Param] ([Param], [Code], [Description], [FlagField1]) VALUES ('TELEPHONE_TYPE', 'FAX', 'Fax', 1)")
+        Dim typNumbers() As cls_Telephone = {New cls_Telephone With {.TelephoneTypeID = lTelephoneTypeID, .TelephoneNo = "02 9000 0001", .IsDefault = YesNoType.Yes},
+                                             New cls_Telephone With {.TelephoneTypeID = lFaxTypeID, .TelephoneNo = "02 9000 0002", .IsDefault = YesNoType.Yes}}
+        For Each bIsTelephone As Boolean In {True, False}
+            Dim cmbNumbers As New AdvancedTextBox.StdComboBox
+            Assert.True(clsTelephone.PopulateTelephoneToComboBox(typNumbers, cmbNumbers, gtypConnection, bIsTelephone))
+            Dim sNumber As String = If(bIsTelephone, "02 9000 0001", "02 9000 0002")
+            Assert.Equal(sNumber & " shown of " & sNumber, cmbNumbers.Text & " shown of " & String.Join(", ", cmbNumbers.Items.Cast(Of String)))
+        Next
+    End Sub
+
+    <Fact>
     Public Sub BookingReference_IsFoundOnceSaved()
         StartOnNewDatabase("TransportBookingTest")
         SetUpCustomerAndCarrier()
