@@ -33,7 +33,7 @@ Partial Public Class clsServerQueue
                 typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException, MsgBoxStyle.Critical)
                 Return False
             ElseIf typConnection.dbcConnector.DatasetIsEmpty(dsStockMovement) = LANTAVIA.Enums.TrueFalseErrorType.True Then
-                If typServerQueue.ActionEnum = 42 Then
+                If typServerQueue.ActionEnum = 42 OrElse typServerQueue.ActionEnum = 43 Then
                     typConnection.chlHandler.Err_Handler(MethodBase.GetCurrentMethod.Name, New Exception("Unable to find header pick information for Stock Movement ID " & llID), MsgBoxStyle.Critical)
                     Return False
                 End If

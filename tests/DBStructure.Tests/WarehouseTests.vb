@@ -127,6 +127,18 @@ Public Class WarehouseTests
     End Sub
 
     <Fact>
+    Public Sub StockMovementPickAndPutAway_QueuedWithoutItsHandheldHeader_StaysQueuedAndTellsWhy()
+        ' A stock movement queued for pick and put-away (action 43) with no pick header sent from the handheld.
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [StockMovement] ([StockMovementNo], [PrincipalID], [FromWarehouseID], [ToWarehouseID]) VALUES ('SM1', @PrincipalID, @WarehouseID, @WarehouseID)",
+                                                        New Hashtable From {{"@PrincipalID", _lPrincipalID}, {"@WarehouseID", _lWarehouseID}}))
+        Dim lMovementID As Long = gtypConnection.dbcConnector.Identity
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [UserID]) VALUES (@Type, @MovementID, 43, GETDATE(), @UserID)",
+                                                        New Hashtable From {{"@Type", CInt(eServerQueueReferenceType.StockMovement)}, {"@MovementID", lMovementID}, {"@UserID", gchlHandler.UserID}}))
+        DBStructure.clsServerQueue.ProcessQueue(gtypConnection, Nothing, True)
+        Assert.Contains("Unable to find header pick information for Stock Movement ID " & lMovementID, CStr(Scalar("SELECT [LastError] FROM [ServerQueue]")))
+    End Sub
+
+    <Fact>
     Public Sub AWarehouseIsSavedWithItsIDAndTwoBinsInIt()
         Dim typWarehouse As New cls_WMS_Warehouse With {.Code = "WH2", .Description = "Second warehouse"}
         typWarehouse.WarehouseTargets.Add(New cls_WMS_WarehouseTargets With {.TargetMonth = 1, .StoreTarget = 5000})
