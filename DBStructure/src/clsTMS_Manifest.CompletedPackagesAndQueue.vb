@@ -120,8 +120,9 @@ Partial Public Class clsTMS_Manifest
                                 strSql &= " AND LocationReferenceTypeID = " & GetID(typConnection, "TRACKING_LOCATION", e_TrackingLocation.Depot, ReturnTypes.NumField1, False)
                                 bHasWorked = typConnection.dbcConnector.ExecTransaction(strSql)
                             Else
-                                strSql = "SELECT TMS_Manifest.ToDepotID FROM TMS_Manifest INNER JOIN TMS_ManifestLine ON TMS_ManifestLine.ManifestID = TMS_Manifest.ID WHERE TMS_ManifestLine.ID = " & dicPackages(lPackage)
-                                datSet = typConnection.dbcConnector.GetDataSet(strSql)
+                                ' The batch above has deleted the manifest line, so its manifest is found by the ID read before it.
+                                strSql = "SELECT TMS_Manifest.ToDepotID FROM TMS_Manifest WHERE TMS_Manifest.ID = @ManifestID"
+                                datSet = typConnection.dbcConnector.GetDataSet(strSql, "Table", New Hashtable From {{"@ManifestID", typManifestLine.ManifestID}})
 
                                 strSql = "DELETE FROM TMS_ConsignmentPlanning WHERE ConsignmentID = " & typLine.ConsignmentID
                                 If typLine.CNItemLineID > 0 Then

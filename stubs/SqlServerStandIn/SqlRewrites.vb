@@ -753,6 +753,12 @@ Friend Module SqlRewrites
         Dim bFound As Boolean = False
         Dim lstOthers As New List(Of String)
         Dim lstSources As List(Of TableSource) = SplitSources(sFrom)
+        ' A target LEFT JOINed changes only the rows that it joins, as when it is INNER JOINed.
+        For Each typSource As TableSource In lstSources.Skip(1).Where(Function(typJoin) typJoin.JoinWord.StartsWith("LEFT"))
+            Dim sName As String = "", sAlias As String = ""
+            SourceNames(typSource.Source, sName, sAlias)
+            If PlainName(sAlias, mskSQL).Equals(PlainName(sTarget, mskSQL), StringComparison.OrdinalIgnoreCase) Then typSource.JoinWord = "INNER JOIN"
+        Next
         If lstSources.Skip(1).Any(Function(typJoin) typJoin.JoinWord.StartsWith("LEFT")) AndAlso
            lstSources.Skip(1).All(Function(typJoin) typJoin.JoinWord.StartsWith("LEFT") OrElse typJoin.JoinWord = "JOIN" OrElse typJoin.JoinWord = "INNER JOIN") Then
             Dim iTarget As Integer = lstSources.FindIndex(Function(typSource)
