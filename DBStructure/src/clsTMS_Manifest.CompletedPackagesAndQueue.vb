@@ -69,6 +69,7 @@ Partial Public Class clsTMS_Manifest
                         ' True on the last line of a run of equal ConsignmentIDs, so status
                         ' and planning are handled once per consignment.
                         If i = typPackage.TransportPackageLines.Count - 1 OrElse typLine.ConsignmentID <> typPackage.TransportPackageLines(i + 1).ConsignmentID Then
+                            bCompletedPicked = False
                             strSql = "SELECT PhysicalStatusID FROM TMS_Consignment WHERE ID = " & typLine.ConsignmentID
                             datSet = typConnection.dbcConnector.GetDataSet(strSql)
                             Select Case typConnection.dbcConnector.DatasetIsEmpty(datSet)

@@ -319,6 +319,32 @@ Public Class TransportTests
     End Sub
 
     <Fact>
+    Public Sub PackageTakenOffACompletedManifest_SetsOnlyItsPickedUpConsignmentBackToAvailable()
+        StartOnNewDatabase("TransportPackageRemovalTest")
+        SetUpCustomerAndCarrier()
+        Insert("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CONSIGN_OPER_STATUS', '74', 'Picked up', 74), ('CONSIGN_OPER_STATUS', '75', 'Available', 75)")
+        clsParamVar.Reset(gtypConnection, "CONSIGN_OPER_STATUS")
+        ' An empty package on an outbound line, then a package on a completed linehaul line to Melbourne: a
+        ' picked-up consignment, then an arrived one.
+        Dim lPickedUpID As Long = BookTwoLines().ID
+        Dim lArrivedID As Long = BookTwoLines().ID
+        Insert("UPDATE [TMS_Consignment] SET [PhysicalStatusID] = (SELECT [ID] FROM [Param] WHERE [Param] = 'CONSIGN_OPER_STATUS' AND [NumField1] = CASE WHEN [TMS_Consignment].[ID] = @PickedUp THEN 74 ELSE 4 END)",
+               New Hashtable From {{"@PickedUp", lPickedUpID}})
+        Dim lManifestID As Long = Insert("INSERT INTO [TMS_Manifest] ([ToDepotID]) VALUES (2)")
+        Dim lEmptyPackageID As Long = Insert("INSERT INTO [TMS_TransportPackage] ([PackageNumber]) VALUES ('P0')")
+        Dim lOutboundLineID As Long = Insert("INSERT INTO [TMS_ManifestLine] ([ManifestID], [TransportPackageID], [ManifestType]) VALUES (@Manifest, @Package, @Type)",
+                                             New Hashtable From {{"@Manifest", lManifestID}, {"@Package", lEmptyPackageID}, {"@Type", CInt(e_ManifestType.Outbound)}})
+        Dim lPackageID As Long = Insert("INSERT INTO [TMS_TransportPackage] ([PackageNumber]) VALUES ('P1')")
+        Insert("INSERT INTO [TMS_TransportPackageLine] ([ConsignmentID], [TransportPackageID]) VALUES (@PickedUp, @Package), (@Arrived, @Package)", New Hashtable From {{"@PickedUp", lPickedUpID}, {"@Arrived", lArrivedID}, {"@Package", lPackageID}})
+        Dim lLineID As Long = Insert("INSERT INTO [TMS_ManifestLine] ([ManifestID], [TransportPackageID], [ManifestType]) VALUES (@Manifest, @Package, @Type)",
+                                     New Hashtable From {{"@Manifest", lManifestID}, {"@Package", lPackageID}, {"@Type", CInt(e_ManifestType.Line_Haul)}})
+
+        Assert.True(clsTMS_Manifest.RemovePackagesFromCompletedManifest(New Dictionary(Of Long, Long) From {{lEmptyPackageID, lOutboundLineID}, {lPackageID, lLineID}}, gtypConnection, New clsTrackingParams(gtypConnection)), gchlHandler.GetMessageHistory())
+        Assert.Equal({"75", "4"}, ReadLines("SELECT [Param].[NumField1] FROM [TMS_Consignment] INNER JOIN [Param] ON [Param].[ID] = [TMS_Consignment].[PhysicalStatusID] WHERE [TMS_Consignment].[ID] IN (@PickedUp, @Arrived) ORDER BY [TMS_Consignment].[ID]",
+                                            "|", New Hashtable From {{"@PickedUp", lPickedUpID}, {"@Arrived", lArrivedID}}))
+    End Sub
+
+    <Fact>
     Public Sub Manifest_IsCostedForItsCarrier()
         StartOnNewDatabase("TransportManifestCostTest")
         Assert.True(gsecSecurity.Login("admin", "admin", False))
