@@ -31,6 +31,7 @@ Partial Public Class clsTMS_Manifest
             Dim lstCnItem As New List(Of Long)
             For Each lPackage As Long In dicPackages.Keys
                 Dim typManifestLine = clsManifestLine.GetTMS_ManifestLine(dicPackages(lPackage), typConnection)
+                bUndelivered = False
                 If typManifestLine.ManifestType = e_ManifestType.Outbound Then
                     bUndelivered = True
                 End If
