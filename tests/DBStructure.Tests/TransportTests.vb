@@ -324,15 +324,15 @@ Public Class TransportTests
         SetUpCustomerAndCarrier()
         Insert("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('CONSIGN_OPER_STATUS', '74', 'Picked up', 74), ('CONSIGN_OPER_STATUS', '75', 'Available', 75)")
         clsParamVar.Reset(gtypConnection, "CONSIGN_OPER_STATUS")
-        ' An empty package on an outbound line, then a package on a completed linehaul line to Melbourne: a
-        ' picked-up consignment, then an arrived one.
+        ' An empty package on an outbound line with its own next leg, then a package on a completed linehaul
+        ' line to Melbourne: a picked-up consignment, then an arrived one.
         Dim lPickedUpID As Long = BookTwoLines().ID
         Dim lArrivedID As Long = BookTwoLines().ID
         Insert("UPDATE [TMS_Consignment] SET [PhysicalStatusID] = (SELECT [ID] FROM [Param] WHERE [Param] = 'CONSIGN_OPER_STATUS' AND [NumField1] = CASE WHEN [TMS_Consignment].[ID] = @PickedUp THEN 74 ELSE 4 END)",
                New Hashtable From {{"@PickedUp", lPickedUpID}})
         Dim lManifestID As Long = Insert("INSERT INTO [TMS_Manifest] ([ToDepotID]) VALUES (2)")
         Dim lEmptyPackageID As Long = Insert("INSERT INTO [TMS_TransportPackage] ([PackageNumber]) VALUES ('P0')")
-        Dim lOutboundLineID As Long = Insert("INSERT INTO [TMS_ManifestLine] ([ManifestID], [TransportPackageID], [ManifestType]) VALUES (@Manifest, @Package, @Type)",
+        Dim lOutboundLineID As Long = Insert("INSERT INTO [TMS_ManifestLine] ([ManifestID], [TransportPackageID], [ManifestType], [NextPlanningID]) VALUES (@Manifest, @Package, @Type, 1)",
                                              New Hashtable From {{"@Manifest", lManifestID}, {"@Package", lEmptyPackageID}, {"@Type", CInt(e_ManifestType.Outbound)}})
         Dim lPackageID As Long = Insert("INSERT INTO [TMS_TransportPackage] ([PackageNumber]) VALUES ('P1')")
         Insert("INSERT INTO [TMS_TransportPackageLine] ([ConsignmentID], [TransportPackageID]) VALUES (@PickedUp, @Package), (@Arrived, @Package)", New Hashtable From {{"@PickedUp", lPickedUpID}, {"@Arrived", lArrivedID}, {"@Package", lPackageID}})
