@@ -2555,7 +2555,8 @@ CREATE TABLE [UnavailableDates] (
     [WarehouseID] bigint NOT NULL DEFAULT 0,
     [UnavailReasonID] bigint NOT NULL DEFAULT 0,
     [TypeID] int NOT NULL DEFAULT 0,
-    [Active] int NOT NULL DEFAULT 1
+    [Active] int NOT NULL DEFAULT 1,
+    [ReasonDesc] nvarchar(255) NOT NULL DEFAULT ''
 )
 GO
 

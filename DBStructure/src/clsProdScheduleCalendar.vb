@@ -258,7 +258,7 @@ Public Class clsProdScheduleCalendar
     Private Function MergeUnavailableDates(ByRef xtraCalendar As DevExpress.XtraScheduler.SchedulerControl)
         Try
 
-            Dim sSelectUnavail As String = String.Concat(" WHERE [Active] = 1 AND TypeId = ", e_UnavailableDateType.VALLATRO)
+            Dim sSelectUnavail As String = String.Concat(" WHERE [Active] = 1 AND TypeId = ", CInt(e_UnavailableDateType.VALLATRO))
             Dim sSQL_UnavailableDates As String = clsUnavailableDates.GetSQL_UnavailableDates(_typConnection, sSelectUnavail)
             Dim dts As DataSet = _typConnection.dbcConnector.GetDataSet(sSQL_UnavailableDates)
             Select Case _typConnection.dbcConnector.DatasetIsEmpty(dts)

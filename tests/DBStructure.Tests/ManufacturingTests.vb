@@ -168,6 +168,21 @@ Public Class ManufacturingTests
         End With
     End Sub
 
+    <Fact>
+    Public Sub ProductionScheduleCalendar_MarksEachActiveBatchPlanningUnavailableDay_AsAHoliday()
+        ' A holiday for batch planning and a depot's day off for deliveries, as stored.
+        For Each typDay In {(dteDay:=New Date(2026, 4, 6), eType:=LANTAVIA.Enums.e_UnavailableDateType.VALLATRO, sReason:="Easter Monday"),
+                            (dteDay:=New Date(2026, 4, 7), eType:=LANTAVIA.Enums.e_UnavailableDateType.TMS, sReason:="Depot closed")}
+            Insert("INSERT INTO [UnavailableDates] ([DateDayUnavail], [TypeID], [Active], [ReasonDesc]) VALUES (@Day, @Type, 1, @Reason)",
+                   New Hashtable From {{"@Day", typDay.dteDay}, {"@Type", CInt(typDay.eType)}, {"@Reason", typDay.sReason}})
+        Next
+        Dim xtraCalendar As New DevExpress.XtraScheduler.SchedulerControl
+        Using frmHost As New Form
+            Assert.True(New DBStructure.clsProdScheduleCalendar(frmHost, gtypConnection).InitialiseCalendar(xtraCalendar, New DevExpress.XtraScheduler.SchedulerStorage, New DBStructure.GanttDataLoadCriteria))
+        End Using
+        Assert.Equal({"6/4 Easter Monday"}, xtraCalendar.WorkDays.OfType(Of DevExpress.XtraScheduler.Holiday).Select(Function(typHoliday) typHoliday.Date.ToString("d/M") & " " & typHoliday.DisplayName))
+    End Sub
+
     ''' <summary>
     ''' A production line as its screens leave it, with the first stage and the VIN prefix: its year
     ''' from the first of January, iDays days from dteStart (two a day, the third unavailable), two
