@@ -1420,6 +1420,8 @@ Public Class clsPutAway
                     If typAltUOM.ConversionQty > 1 And bDoNotSplitPalletByPalletQty = False Then
                         iBinCount = CType(Math.Ceiling(dtvBatchBins.Item(x).Item("StockQty") / typAltUOM.ConversionQty), Integer)
 
+                    Else
+                        iBinCount = 1
                     End If
 
                     If iBinCount > 1 Then

@@ -43,10 +43,10 @@ Public Class WarehouseTests
         Return {"WMS_ProdWHBatchBin", "WMS_ProdWHBatch", "WMS_ProdWH"}.Select(Function(sTable) CDec(Scalar("SELECT SUM([SOHQty]) FROM [" & sTable & "]"))).ToArray
     End Function
 
-    ''' <summary>A stock adjustment of dQty into (or out of) the bin, as the stock adjustment screen saves it.</summary>
-    Private Function Adjust(ByVal dQty As Decimal, Optional ByVal lBinID As Long = 0) As Boolean
+    ''' <summary>A stock adjustment of dQty into (or out of) the bin, of batch sBatch, as the stock adjustment screen saves it.</summary>
+    Private Function Adjust(ByVal dQty As Decimal, Optional ByVal lBinID As Long = 0, Optional ByVal sBatch As String = "") As Boolean
         Return DBStructure.clsStockAdjustment.SaveStockAdjustment({New cls_WMS_StockTransaction With {
-            .PrincipalID = _lPrincipalID, .WarehouseID = _lWarehouseID, .ProductID = _lProductID, .BinLocationID = If(lBinID = 0, _lBinID, lBinID), .Qty = dQty, .TransactionQty = dQty,
+            .PrincipalID = _lPrincipalID, .WarehouseID = _lWarehouseID, .ProductID = _lProductID, .BinLocationID = If(lBinID = 0, _lBinID, lBinID), .Qty = dQty, .TransactionQty = dQty, .Serial_Batch = sBatch,
             .TransactionType = StockTransType.STOCKADJUST, .TransactionDate = Now, .DocumentDate = Today, .UserID = gchlHandler.UserID, .Reference = "Count"}}, gtypConnection)
     End Function
 
@@ -378,6 +378,20 @@ Public Class WarehouseTests
         ' All of it to the other bin, the only one it can go to.
         Assert.Equal(lBin2 & ":15", String.Join(";", typPutAway.BatchBins.Select(Function(typBin) typBin.BinLocationID & ":" & typBin.PickedQty)))
         Assert.Equal("", gchlHandler.GetMessageHistory())
+    End Sub
+
+    <Fact>
+    Public Sub APutAwayOfTwoBatchesWithPalletSplittingSwitchedOffPutsEachWholeIntoABin()
+        ' Two batches of fifteen in the receipt bin, of a product that goes ten to a pallet, and the preference that keeps them whole.
+        Assert.True(Adjust(15))
+        Assert.True(Adjust(15, sBatch:="B2"))
+        Dim lBin2 As Long = NewBin("A-02"), lBin3 As Long = NewBin("A-03")
+        Dim lPallet As Long = Insert("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) SELECT 'UNIT_OF_MEASURE', 'PAL', 'Pallet', [ID] FROM [Param] WHERE [Param] = 'UOM_TYPE' AND [NumField1] = 1")
+        Insert("INSERT INTO [ProdAltUOM] ([ProductID], [UOMID], [ConversionQty]) VALUES (@ProductID, @Pallet, 10)", New Hashtable From {{"@ProductID", _lProductID}, {"@Pallet", lPallet}})
+        Insert("INSERT INTO [ClientPreferences] ([FieldName], [DefaultID]) SELECT 'DO_NOT_SPLIT_PUTAWAY_BY_PALLET_QT', [ID] FROM [Param] WHERE [Param] = 'YESNO' AND [Code] = 'Yes'")
+        Dim typPutAway As New cls_WMS_PutAway With {.PutAwayDate = Today, .WarehouseID = _lWarehouseID, .BinLocationID = _lBinID, .PrincipalID = _lPrincipalID, .SystemType = e_SystemType.WMS}
+        Assert.True(DBStructure.clsPutAway.PopulateSuggestedBins(typPutAway, gtypConnection), Why())
+        Assert.Equal(lBin2 & ":15;" & lBin3 & ":15", String.Join(";", typPutAway.BatchBins.Select(Function(typBin) typBin.BinLocationID & ":" & typBin.PickedQty)))
     End Sub
 
     <Fact>
