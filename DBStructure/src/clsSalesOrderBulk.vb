@@ -303,7 +303,7 @@ Public Class clsSalesOrderBulk
                 Dim lStatusID As Long = CLng(rsStatus.Tables(0).Rows(0).Item("OperationalStatusID"))
                 sSQL = clsSalesOrderLine.GetSQL_RollbackCommitments(typOrderLine.SalesOrderID, 0, lStatusID, typConnection, True, False) & vbNewLine
 
-                sSQL &= "DELETE FROM SalesOrderBatchDetail WHERE SalesOrderID = " & typOrderLine.ID & vbNewLine
+                sSQL &= "DELETE FROM SalesOrderBatchDetail WHERE SalesOrderLineID = " & typOrderLine.ID & vbNewLine
                 sSQL &= "DELETE FROM SalesOrderLine WHERE ID = " & typOrderLine.ID
 
                 DeleteOrderLine = typConnection.dbcConnector.ExecTransaction(sSQL)

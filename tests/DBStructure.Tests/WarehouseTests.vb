@@ -355,6 +355,26 @@ Public Class WarehouseTests
         Assert.Equal({10D, 10D, 10D}, Stock())
     End Sub
 
+    <Fact>
+    Public Sub ALineDeletedFromASalesOrderTakesItsOwnBatchLines_NotAnotherOrders()
+        ' Order SO1 of two lines and order SO2 of one, each line with a batch line; SO1's second line has SO2's ID (2).
+        Dim lStatusID As Long = DBStructure.clsParamVar.GetID(gtypConnection, "SALES_ORDER_PHYSICAL_STATUS", eSalesOrdPhysicalStatus.Entered)
+        Dim lOrderIDs As Long() = {"SO1", "SO2"}.Select(Function(sOrderNo) Insert("INSERT INTO [SalesOrder] ([OrderNo], [OperationalStatusID], [WarehouseID]) VALUES (@OrderNo, @Status, @WarehouseID)",
+                                                                                    New Hashtable From {{"@OrderNo", sOrderNo}, {"@Status", lStatusID}, {"@WarehouseID", _lWarehouseID}})).ToArray
+        Dim typLines As cls_SalesOrderLine() = {lOrderIDs(0), lOrderIDs(0), lOrderIDs(1)}.Select(Function(lOrderID) New cls_SalesOrderLine With {.SalesOrderID = lOrderID, .WarehouseID = _lWarehouseID,
+            .ID = Insert("INSERT INTO [SalesOrderLine] ([SalesOrderID], [ProductID], [WarehouseID], [QtyOrdered], [SOHQtyOrdered]) VALUES (@OrderID, @ProductID, @WarehouseID, 1, 1)",
+                         New Hashtable From {{"@OrderID", lOrderID}, {"@ProductID", _lProductID}, {"@WarehouseID", _lWarehouseID}})}).ToArray
+        For Each typLine As cls_SalesOrderLine In typLines
+            Insert("INSERT INTO [SalesOrderBatchDetail] ([SalesOrderID], [SalesOrderLineID], [ProductID], [QtyOrdered]) VALUES (@OrderID, @LineID, @ProductID, 1)",
+                   New Hashtable From {{"@OrderID", typLine.SalesOrderID}, {"@LineID", typLine.ID}, {"@ProductID", _lProductID}})
+        Next
+
+        ' SO1's second line deleted as the bulk entry saves it: its batch line goes, SO2's stays.
+        Assert.True(DBStructure.clsSalesOrderBulk.SaveBulkDetails(New List(Of cls_SalesOrder), New List(Of cls_SalesOrderLine) From {typLines(1)}, gtypConnection), Why())
+        Assert.Equal({CStr(typLines(0).ID), CStr(typLines(2).ID)}, ReadLines("SELECT [ID] FROM [SalesOrderLine] ORDER BY [ID]"))
+        Assert.Equal({CStr(typLines(0).ID), CStr(typLines(2).ID)}, ReadLines("SELECT [SalesOrderLineID] FROM [SalesOrderBatchDetail] ORDER BY [SalesOrderLineID]"))
+    End Sub
+
     ''' <summary>A put-away of the receipt bin, and one of a stock order whose fifteen were received into it.</summary>
     <Theory>
     <InlineData(False)>
