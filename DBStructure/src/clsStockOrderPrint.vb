@@ -324,14 +324,15 @@ Public Class clsStockOrderPrint
 
             With _typStockorder
                 ' The order barcode encodes OrderNo and BackOrderNo joined by "-", for example
-                ' 1234-0.
-                _hstImages("BARCODE_NUMBER") = clsBarCodeInfo.GetBarCodeImage("STOCKORDER_ORDERNO", .OrderNo & "-" & .BackOrderNo, _typConnection, False)
-                _hstImages("BARCODE_REFERENCE") = clsBarCodeInfo.GetBarCodeImage("STOCKORDER_REFERENCE", .Reference, _typConnection, False)
-                _hstImages("LABEL_LOGO") = typDebtor.Logo
+                ' 1234-0. The images are keyed by the order's ID (BARCODE_NUMBER_42 for order 42),
+                ' so orders printed in one batch keep their own images in the shared table.
+                _hstImages("BARCODE_NUMBER_" & .ID) = clsBarCodeInfo.GetBarCodeImage("STOCKORDER_ORDERNO", .OrderNo & "-" & .BackOrderNo, _typConnection, False)
+                _hstImages("BARCODE_REFERENCE_" & .ID) = clsBarCodeInfo.GetBarCodeImage("STOCKORDER_REFERENCE", .Reference, _typConnection, False)
+                _hstImages("LABEL_LOGO_" & .ID) = typDebtor.Logo
                 ' The debtor's logo is used when there is one, and otherwise the stored image
                 ' named CompanyLogo.
-                If _hstImages("LABEL_LOGO") Is Nothing Then
-                    _hstImages("LABEL_LOGO") = clsImages.BytesToImage(clsImages.GetImages(" WHERE [Name] = " & _typConnection.dbcConnector.Str2SQL("CompanyLogo"), _typConnection).ImageContent, _typConnection)
+                If _hstImages("LABEL_LOGO_" & .ID) Is Nothing Then
+                    _hstImages("LABEL_LOGO_" & .ID) = clsImages.BytesToImage(clsImages.GetImages(" WHERE [Name] = " & _typConnection.dbcConnector.Str2SQL("CompanyLogo"), _typConnection).ImageContent, _typConnection)
                 End If
             End With
 
@@ -341,6 +342,10 @@ Public Class clsStockOrderPrint
                 ' in here. For example, the second of three pages gets "2 / 3".
                 _stbCurrentPage.Replace("%PageNo%", (iPageNo + 1) & " / " & _sPages.Length)
                 _sPages(iPageNo) = _stbCurrentPage.ToString
+                ' The pages name the images by the keys of this order.
+                For Each sImage As String In {"BARCODE_NUMBER", "BARCODE_REFERENCE", "LABEL_LOGO"}
+                    _sPages(iPageNo) = Replace(_sPages(iPageNo), sImage, sImage & "_" & _typStockorder.ID, , , CompareMethod.Text)
+                Next
                 clsPrinting.GetPrintingImages(_sPages(iPageNo), _hstImages, _typConnection)
             Next
 
