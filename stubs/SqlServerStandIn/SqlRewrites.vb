@@ -753,20 +753,16 @@ Friend Module SqlRewrites
         Dim bFound As Boolean = False
         Dim lstOthers As New List(Of String)
         Dim lstSources As List(Of TableSource) = SplitSources(sFrom)
+        Dim iTarget As Integer = lstSources.FindIndex(Function(typSource)
+                                                         Dim sName As String = "", sAlias As String = ""
+                                                         SourceNames(typSource.Source, sName, sAlias)
+                                                         Return PlainName(sAlias, mskSQL).Equals(PlainName(sTarget, mskSQL), StringComparison.OrdinalIgnoreCase)
+                                                     End Function)
         ' A target LEFT JOINed changes only the rows that it joins, as when it is INNER JOINed.
-        For Each typSource As TableSource In lstSources.Skip(1).Where(Function(typJoin) typJoin.JoinWord.StartsWith("LEFT"))
-            Dim sName As String = "", sAlias As String = ""
-            SourceNames(typSource.Source, sName, sAlias)
-            If PlainName(sAlias, mskSQL).Equals(PlainName(sTarget, mskSQL), StringComparison.OrdinalIgnoreCase) Then typSource.JoinWord = "INNER JOIN"
-        Next
+        If iTarget > 0 AndAlso lstSources(iTarget).JoinWord.StartsWith("LEFT") Then lstSources(iTarget).JoinWord = "INNER JOIN"
         If lstSources.Skip(1).Any(Function(typJoin) typJoin.JoinWord.StartsWith("LEFT")) AndAlso
            lstSources.Skip(1).All(Function(typJoin) typJoin.JoinWord.StartsWith("LEFT") OrElse typJoin.JoinWord = "JOIN" OrElse typJoin.JoinWord = "INNER JOIN") Then
-            Dim iTarget As Integer = lstSources.FindIndex(Function(typSource)
-                                                             Dim sName As String = "", sAlias As String = ""
-                                                             SourceNames(typSource.Source, sName, sAlias)
-                                                             Return PlainName(sAlias, mskSQL).Equals(PlainName(sTarget, mskSQL), StringComparison.OrdinalIgnoreCase)
-                                                         End Function)
-            If iTarget < 0 OrElse lstSources(iTarget).JoinWord.StartsWith("LEFT") Then Return sText
+            If iTarget < 0 Then Return sText
             Return RewriteUpdateLeftJoin(lstSources, iTarget, sSets, If(iWhere < 0, "", sText.Substring(iWhere + 5)))
         End If
         For Each typSource As TableSource In lstSources

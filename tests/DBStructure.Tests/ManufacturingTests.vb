@@ -515,7 +515,7 @@ Public Class ManufacturingTests
 
         ' Fixing takes the 4 line off the total and leaves 2 on the 8 line, so the legs come to 0.
         Assert.Equal(0L, New DBStructure.clsMFGJob(gtypConnection).MFGJobNegativeStock(lJob, True, False))
-        Assert.Equal({2D, 0D, -2D}, gtypConnection.dbcConnector.GetDataSet("SELECT [Quantity] FROM [MFG_JobProcess] ORDER BY [ID]").Tables(0).Rows.Cast(Of DataRow).Select(Function(r) CDec(r(0))))
+        Assert.Equal({"2", "0", "-2"}, ReadLines("SELECT [Quantity] FROM [MFG_JobProcess] ORDER BY [ID]"))
     End Sub
 
 End Class

@@ -129,11 +129,10 @@ Public Class WarehouseTests
     <Fact>
     Public Sub StockMovementPickAndPutAway_QueuedWithoutItsHandheldHeader_StaysQueuedAndTellsWhy()
         ' A stock movement queued for pick and put-away (action 43) with no pick header sent from the handheld.
-        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [StockMovement] ([StockMovementNo], [PrincipalID], [FromWarehouseID], [ToWarehouseID]) VALUES ('SM1', @PrincipalID, @WarehouseID, @WarehouseID)",
-                                                        New Hashtable From {{"@PrincipalID", _lPrincipalID}, {"@WarehouseID", _lWarehouseID}}))
-        Dim lMovementID As Long = gtypConnection.dbcConnector.Identity
-        Assert.True(gtypConnection.dbcConnector.ExecSQL("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [UserID]) VALUES (@Type, @MovementID, 43, GETDATE(), @UserID)",
-                                                        New Hashtable From {{"@Type", CInt(eServerQueueReferenceType.StockMovement)}, {"@MovementID", lMovementID}, {"@UserID", gchlHandler.UserID}}))
+        Dim lMovementID As Long = Insert("INSERT INTO [StockMovement] ([StockMovementNo], [PrincipalID], [FromWarehouseID], [ToWarehouseID]) VALUES ('SM1', @PrincipalID, @WarehouseID, @WarehouseID)",
+                                         New Hashtable From {{"@PrincipalID", _lPrincipalID}, {"@WarehouseID", _lWarehouseID}})
+        Insert("INSERT INTO [ServerQueue] ([ReferenceTypeEnum], [ReferenceID], [ActionEnum], [LogWhen], [UserID]) VALUES (@Type, @MovementID, 43, GETDATE(), @UserID)",
+               New Hashtable From {{"@Type", CInt(eServerQueueReferenceType.StockMovement)}, {"@MovementID", lMovementID}, {"@UserID", gchlHandler.UserID}})
         DBStructure.clsServerQueue.ProcessQueue(gtypConnection, Nothing, True)
         Assert.Contains("Unable to find header pick information for Stock Movement ID " & lMovementID, CStr(Scalar("SELECT [LastError] FROM [ServerQueue]")))
     End Sub
