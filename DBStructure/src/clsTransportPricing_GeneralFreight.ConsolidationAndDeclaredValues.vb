@@ -59,7 +59,7 @@ Partial Public Class clsTransportPricing_GeneralFreight
                 strSQLQuery &= " AND TMS_ManifestLine.ManifestType = " & e_ManifestType.AutoDelivery & ")"
             Else
                 strSQLQuery &= " AND TMS_ManifestLine.ManifestType = " & e_ManifestType.Delivery
-                strSQLQuery &= " AND TMS_ManifestLine.LineStatusID <> " & clsParamVar.GetID(_typConnection, "TRACKING_STATUS", e_ManifestStatus.Removed, ReturnTypes.NumField1, False) & ")"
+                strSQLQuery &= " AND TMS_ManifestLine.LineStatusID <> " & clsParamVar.GetID(_typConnection, "MANIFEST_STATUS", e_ManifestStatus.Removed, ReturnTypes.NumField1, False) & ")"
             End If
             strSQLQuery &= " AND TMS_Consignment.ID <> " & typConsignment.ID
             strSQLQuery &= " AND TMS_Consignment.OverrideSubTotal = 0 "

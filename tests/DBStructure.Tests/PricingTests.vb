@@ -281,6 +281,37 @@ Public Class PricingTests
     End Sub
 
     <Fact>
+    Public Sub ConsolidatedFreight_IsNotPricedWithAConsignmentOnAManifestThatThisOneWasRemovedFrom()
+        ' Two depots with their areas, a customer priced consolidated, and the removed status of manifest lines.
+        For Each sDepot As String In {"SYD", "MEL"}
+            Insert("INSERT INTO [PickupDeliveryArea] ([Code], [Description], [DepotID]) VALUES (@Code, @Code, @DepotID)",
+                   New Hashtable From {{"@Code", sDepot}, {"@DepotID", Insert("INSERT INTO [TMS_Depot] ([Code], [Name]) VALUES (@Code, @Code)", New Hashtable From {{"@Code", sDepot}})}})
+        Next
+        Dim lDebtorID As Long = Insert("INSERT INTO [Debtor] ([DebtorNo], [DebtorName], [AllowConsolidatedPricing]) VALUES ('CUST1', 'First customer', 1)")
+        Dim lRemovedID As Long = Insert("INSERT INTO [Param] ([Param], [Code], [Description], [NumField1]) VALUES ('MANIFEST_STATUS', 'REMOVED', 'Removed', @Removed)", New Hashtable From {{"@Removed", CInt(e_ManifestStatus.Removed)}})
+        ' Two consignments to the same receiver on one delivery manifest, the first one taken off it again.
+        Dim lstIDs As New List(Of Long)
+        For Each lStatusID As Long In {lRemovedID, DBStructure.clsParamVar.GetID(gtypConnection, "TRACKING_STATUS", e_TrackingStatus.Ready)}
+            Dim typBooked As New LANTAVIA.Entities.cls_TMS_Consignment With {.Consignment_Date = Today, .PickupDate = Today, .DeliveryDate = Today.AddDays(1), .DebtorID = lDebtorID, .SenderName = "Sender", .ReceiverName = "Receiver",
+                                                                             .FinancialStatusID = DBStructure.clsParamVar.GetID(gtypConnection, "CONSIGN_FIN_STATUS", eConsignFinStatus.Entered),
+                                                                             .SenderAddress = New LANTAVIA.Entities.cls_Address With {.Address = "1 George St", .Suburb = "Sydney", .Postcode = "2000"},
+                                                                             .ReceiverAddress = New LANTAVIA.Entities.cls_Address With {.Address = "1 Collins St", .Suburb = "Melbourne", .Postcode = "3000"},
+                                                                             .SenderAreaID = 1, .ReceiverAreaID = 2, .EnteredByID = gchlHandler.UserID, .DateEntered = Now, .LastUserID = gchlHandler.UserID, .LastUpdated = Now,
+                                                                             .ConsignmentLines = {New LANTAVIA.Entities.cls_TMS_ConsignmentLine With {.LineNumber = "1", .Description = "Cartons", .Items = 3, .Weight = 40}}}
+            DBStructure.clsConsignment.PopulateAreaDepots(typBooked, gtypConnection, False)
+            Assert.True(DBStructure.clsConsignment.InsertConsignment(typBooked, gtypConnection))
+            lstIDs.Add(typBooked.ID)
+            Insert("INSERT INTO [TMS_ManifestLine] ([ManifestID], [ConsignmentID], [LineStatusID], [ManifestType]) VALUES (1, @ID, @Status, @Delivery)",
+                   New Hashtable From {{"@ID", typBooked.ID}, {"@Status", lStatusID}, {"@Delivery", CInt(e_ManifestType.Delivery)}})
+        Next
+        Dim typConsignment As LANTAVIA.Entities.cls_TMS_Consignment = DBStructure.clsConsignment.GetConsignment(lstIDs(0), gtypConnection, False, True)
+
+        DBStructure.clsPricingInstance.GetConsignmentPricing(gtypConnection).ConsignmentPricing(typConsignment)
+
+        Assert.Equal(YesNoType.No, typConsignment.ConsolidatedPricingFlag)
+    End Sub
+
+    <Fact>
     Public Sub PricingMethodPriority_ListsTheSeededMethods_RefusesAGap_SavesAnotherOrder()
         Dim frmPriority As DBStructure.frmPricingMethodPriority = Open(Of DBStructure.frmPricingMethodPriority)("mnupricingmethodpriority_edit")
         Assert.Equal(19, Shown(frmPriority, "grdPricingMethodPriority").Count)
