@@ -147,9 +147,9 @@ Public Class clsVehicleType_ML
                     typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, typConnection.dbcConnector.GetErrorException(), MsgBoxStyle.Critical)
                     bStatus = False
                 Case TrueFalseErrorType.True
-                    bStatus = True
-                Case TrueFalseErrorType.False
                     bStatus = False
+                Case TrueFalseErrorType.False
+                    bStatus = True
             End Select
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)

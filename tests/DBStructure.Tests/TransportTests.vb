@@ -402,6 +402,17 @@ Public Class TransportTests
     End Sub
 
     <Fact>
+    Public Sub VehicleTypesText_IsSavedInTheLanguage_AndSavedAgainInPlace()
+        StartOnNewDatabase("TransportVehicleTypeTest")
+        Dim typType As New cls_TMS_VehicleType With {.ID = Insert("INSERT INTO [TMS_VehicleType] ([Code], [Description]) VALUES ('RIGID', 'Rigid truck')"), .Code = "STARR", .Description = "Starrer Lkw"}
+        Assert.True(clsVehicleType_ML.Update_TMS_VehicleType_ML(typType, gtypConnection))
+        Assert.Equal("Starrer Lkw", clsVehicleType.GetTMS_VehicleType(typType.ID, gtypConnection).Description)
+        typType.Description = "Lkw"
+        Assert.True(clsVehicleType_ML.Update_TMS_VehicleType_ML(typType, gtypConnection))
+        Assert.Equal({"STARR|Lkw"}, ReadLines("SELECT [Code], [Description] FROM [TMS_VehicleType_ML]"))
+    End Sub
+
+    <Fact>
     Public Sub TelephoneCombo_ListsAndDefaultsToTheTelephoneOnly_AndAFaxCombo_ToTheFaxOnly()
         StartOnNewDatabase("TransportTelephoneTest")
         ' A default telephone and a default fax, as the telephone grid allows one of each.
