@@ -138,9 +138,8 @@ namespace LANTAVIA.Entities
             MaximumQty = (double)typEffDate.MaximumQty;
             MaximumQtyTypeEnum = typEffDate.MaximumQtyTypeEnum;
 
-            // VariableValue takes FixedValue from the effective date record, the same as
-            // FixedValue does.
-            VariableValue = typEffDate.FixedValue;
+            // The effective date record holds no rate a unit; only a quantity break gives one.
+            VariableValue = 0;
             FixedValue = typEffDate.FixedValue;
         }
 

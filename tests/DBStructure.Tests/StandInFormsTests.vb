@@ -71,6 +71,7 @@ Public Class StandInFormsTests
         Dim typBreaks() As cls_PricingQuantityBreak = Nothing
         DBStructure.clsPricing.GetDebtorPricingValues_QtyBreak(typSearch, typBreaks, gtypConnection)
         Assert.Equal(11.25, CDbl(typSearch.FixedValue))
+        Assert.Equal(0.0, typSearch.VariableValue)
         typSearch.SearchDate = New Date(2026, 2, 15)
         DBStructure.clsPricing.GetDebtorPricingValues_QtyBreak(typSearch, typBreaks, gtypConnection)
         Assert.Equal(10.5, CDbl(typSearch.FixedValue))
