@@ -16,6 +16,7 @@ Public Class frmGetValue : Inherits LANTAVIA_DX_Controls.LANTAVIA_DX_Form
     Private _bBlankAllowed As Boolean
     Private _bCancelPressed As Boolean
     Private _bSavePressed As Boolean
+    Private _bMessageShown As Boolean
     Private _typConnection As IConnectionVars
 
     Public Property ConnectionObject() As IConnectionVars
@@ -37,6 +38,7 @@ Public Class frmGetValue : Inherits LANTAVIA_DX_Controls.LANTAVIA_DX_Form
         Set(ByVal Value As String)
             lblMessage.Text = Value
             lblMessage.Visible = True
+            _bMessageShown = True
             ' The input row sits 3 pixels below the message, whichever of Message or StandardLabel
             ' is set first.
             lblStandard.Top = lblMessage.Bottom + 3
@@ -49,7 +51,7 @@ Public Class frmGetValue : Inherits LANTAVIA_DX_Controls.LANTAVIA_DX_Form
             lblStandard.Text = Value
             lblStandard.Visible = True
             txtStandard.Visible = True
-            If lblMessage.Visible = False Then
+            If Not _bMessageShown Then
                 ' With no message, the input row moves up into the message's place.
                 lblStandard.Top = lblMessage.Top
                 txtStandard.Top = lblStandard.Top

@@ -411,6 +411,12 @@ Public Class PricingTests
         Click(frmValue, "btnSave")
         Assert.Equal("7", frmValue.StandardValue)
         Assert.False(frmValue.CancelPressed)
+        ' A message set before the label, while the form is not yet shown, keeps the input row below it.
+        frmValue = Open(Of DBStructure.frmGetValue)("mnugetvalue", Sub(frm)
+                                                                   frm.Message = "How many boxes?"
+                                                                   frm.StandardLabel = "Quantity"
+                                                               End Sub)
+        Assert.Equal(Ctl(Of Control)(frmValue, "lblMessage").Bottom + 3, Ctl(Of Control)(frmValue, "txtStandard").Top)
 
         Dim frmNumber As DBStructure.frmNumberSelection = Open(Of DBStructure.frmNumberSelection)("mnunumberselection", Sub(frm) frm.MaximumNumber = 10)
         Ctl(Of Control)(frmNumber, "txtNumber").Text = "11"
