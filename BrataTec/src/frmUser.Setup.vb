@@ -466,7 +466,7 @@ Partial Public Class frmUser
                                 ' here.
                                 ChangeReadonly(True)
                             Case TrueFalseErrorType.Error
-                                clsRecordLock.LockRecord(_lLockTypeID, _typUser.ID, gtypConnection, _typUser.Username)
+                                ' The user is dropped, so no lock is taken that Clear or closing could not release.
                                 _typUser = New cls_User
                                 Exit Sub
                         End Select
