@@ -437,35 +437,29 @@ Public Class clsDocument_Support_Note
         Dim typServerFile As cls_FileStructure = Nothing
 
         Try
-            'Save rtf to the local machine
-            Using FileStream As FileStream = New FileStream(sFileName, FileMode.Create)
-                ' The local file is opened with FileMode.Create before the server is asked, so any
-                ' existing file at sFileName is emptied first. If the request fails or the reply has
-                ' an empty Filename, that empty file stays on disk and the function still returns
-                ' True.
-                Dim bw As BinaryWriter = New BinaryWriter(FileStream)
+            ' sServerFullPath is not a path here. It is the description used to look up the
+            ' SUPPORT_LOCATION parameter, whose TextField1 is put in front of sPath. For example,
+            ' a TextField1 of "Base\" and an sPath of "n1.rtf" give "Base\n1.rtf".
+            sPath = typConnection.prmParameters.GetParamClass("SUPPORT_LOCATION", LANTAVIA.Enums.SearchParam_SortByTypes.Description, sServerFullPath).TextField1 & sPath
 
-                ' sServerFullPath is not a path here. It is the description used to look up the
-                ' SUPPORT_LOCATION parameter, whose TextField1 is put in front of sPath. For example,
-                ' a TextField1 of "Base\" and an sPath of "n1.rtf" give "Base\n1.rtf".
-                sPath = typConnection.prmParameters.GetParamClass("SUPPORT_LOCATION", LANTAVIA.Enums.SearchParam_SortByTypes.Description, sServerFullPath).TextField1 & sPath
+            Dim sAPIUrl As String = String.Format("http://{0}:{1}/api/DocumentStorage/GetFile", sysInfo.ServerIP, sysInfo.ServerPortNo)
+            Dim response As HttpResponseMessage = gcmlAPIHelper.GetFile(sAPIUrl, sPath)
+            If response.IsSuccessStatusCode Then
+                typServerFile = JsonConvert.DeserializeObject(Of cls_FileStructure)(response.Content.ReadAsStringAsync.Result)
+            End If
 
-                Dim sAPIUrl As String = String.Format("http://{0}:{1}/api/DocumentStorage/GetFile", sysInfo.ServerIP, sysInfo.ServerPortNo)
-                Dim response As HttpResponseMessage = gcmlAPIHelper.GetFile(sAPIUrl, sPath)
-                If response.IsSuccessStatusCode Then
-                    typServerFile = JsonConvert.DeserializeObject(Of cls_FileStructure)(response.Content.ReadAsStringAsync.Result)
-                End If
-
-                ' This tests Filename rather than FileContent, so content is written whenever the
-                ' reply names a file.
-                If Not typServerFile Is Nothing AndAlso typServerFile.Filename.Length > 0 Then
+            ' The local file is opened only when the reply carries the file, so a failed request
+            ' leaves any existing file at sFileName as it was and returns False.
+            If Not typServerFile Is Nothing AndAlso typServerFile.Filename.Length > 0 AndAlso Not typServerFile.FileContent Is Nothing Then
+                'Save rtf to the local machine
+                Using FileStream As FileStream = New FileStream(sFileName, FileMode.Create)
+                    Dim bw As BinaryWriter = New BinaryWriter(FileStream)
                     bw.Write(typServerFile.FileContent)
-                End If
-                bw.Close()
-                FileStream.Close()
-
+                    bw.Close()
+                    FileStream.Close()
+                End Using
                 Return True
-            End Using
+            End If
 
         Catch ex As Exception
             typConnection.chlHandler.Err_Handler(System.Reflection.MethodBase.GetCurrentMethod.Name, ex, MsgBoxStyle.Critical)

@@ -152,6 +152,33 @@ Public Class ServerTests
         Assert.False(DBStructure.clsDocumentStorage.InsertDocumentStorage(typUnsent, Client.Mod_Start.gtypConnection))
     End Sub
 
+    <Fact>
+    Public Sub ClientCopiesASupportNoteFromTheWebHostAndKeepsTheLocalFileWhenTheHostHasNone()
+        Dim svcServer As New ServiceUnderTest
+        svcServer.StartAsServiceManagerDoes()
+        Try
+            StartClient(False)
+            ' The notes' folder on the server is the SUPPORT_LOCATION row that the description names.
+            Dim sFolder As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SupportNotes") & "\"
+            Dim dbcMain As DBConnector.SQLServer = MainDatabase()
+            Assert.True(dbcMain.ExecSQL("INSERT INTO [Param] ([Param], [Code], [Description], [TextField1]) VALUES ('SUPPORT_LOCATION', 'NOTES', 'DocumentSupportNotePathway', @Folder)",
+                                        New Hashtable From {{"@Folder", sFolder}}))
+            dbcMain.CloseDatabase()
+            Dim typRequest As New PostFileRequest With {.Data = New cls_FileStructure With {.DirectoryFullPath = sFolder, .Filename = "Note 7.rtf", .FileContent = {123, 92, 114, 116, 102}}}
+            Assert.True(New CommonLibrary.APIHelper().SaveFile("http://127.0.0.1:" & cWebPort & "/api/DocumentStorage/SaveFile", typRequest).IsSuccessStatusCode)
+
+            Dim sCopy As String = Path.Combine(Path.GetTempPath(), "Note 7 copy.rtf")
+            Assert.True(DBStructure.clsDocument_Support_Note.SaveRTFToLocalDisk("Note 7.rtf", sCopy, "DocumentSupportNotePathway", Client.Mod_Start.gtypConnection))
+            Assert.Equal(New Byte() {123, 92, 114, 116, 102}, File.ReadAllBytes(sCopy))
+
+            ' A note the web host does not have is not copied: the local file keeps its content and the copy says so.
+            Assert.False(DBStructure.clsDocument_Support_Note.SaveRTFToLocalDisk("Note 8.rtf", sCopy, "DocumentSupportNotePathway", Client.Mod_Start.gtypConnection))
+            Assert.Equal(New Byte() {123, 92, 114, 116, 102}, File.ReadAllBytes(sCopy))
+        Finally
+            svcServer.StopAsServiceManagerDoes()
+        End Try
+    End Sub
+
     Private Shared Function Exchange(ByVal stmClient As NetworkStream, ByVal sMessage As String) As String
         Dim bytMessage() As Byte = Encoding.UTF8.GetBytes(sMessage & Chr(4))
         stmClient.Write(bytMessage, 0, bytMessage.Length)
