@@ -396,6 +396,26 @@ Public Class FinanceTests
     End Sub
 
     <Fact>
+    Public Sub FuelTransactionImport_CountsARowWithAnUnreadableDateAsAProblem_AndTheFileCannotBeSaved()
+        StartWithNewDatabase("FinanceFuelImportTest")
+        Dim lStatusID As Long = Insert("INSERT INTO [Param] ([Param], [Code], [NumField1], [FlagField1]) VALUES ('FLEET_STATUS', 'ACTIVE', 1, 0)")
+        Insert("INSERT INTO [Fleet] ([FleetStatusID], [FleetNo], [RegistrationNo], [GL_Location], [GL_CostCentreID], [GL_AccountID]) VALUES (@StatusID, 'T1', 'ABC123', 1, 1, 1)",
+               New Hashtable From {{"@StatusID", lStatusID}})
+        Dim sFile As String = Path.Combine(Path.GetTempPath(), "Fuel March.csv")
+        File.WriteAllLines(sFile, {"Vehicle Registration,Transaction Date,Transaction Time,Product Code,Odometer,CPL Price,Litres,Amount $ Incl. GST,Product GST,Site Name,Transaction Fee Incl. GST",
+                                   "ABC123,240315,930,D,120500,189.9,100,189.9,17.26,Depot,0.5",
+                                   "ABC123,2403,1015,D,120700,189.9,50,94.95,8.63,Depot,0.5"})
+
+        Using clsFuelImport As New DBStructure.clsImport(enumImportGenDestinationType.FuelTransaction, gtypConnection)
+            Assert.True(clsFuelImport.LoadInputFile(sFile), gchlHandler.GetMessageHistory())
+            Assert.False(clsFuelImport.ProcessImportedTable(New LANTAVIAGrid.XtraDBGridView))
+            Assert.Equal(1L, clsFuelImport.ImportValidRows)
+            Assert.Equal(1L, clsFuelImport.ImportSkippedRows)
+            Assert.False(clsFuelImport.CanSave)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub AnErrorIsReportedOnce_ForTheCallThatMadeIt_NotByALaterRunRolledBackForItsOwnReason()
         StartWithNewDatabase("FinanceErrorOnceTest")
         With gtypConnection.dbcConnector
