@@ -410,7 +410,7 @@ Public Class clsDebtor
                     sSQL = sSQL & GetSQL_Update_Debtor_NonML(typDebtor, sVarImage, typConnection)
                 End If
 
-                ' A cleared logo needs no parameter, because GetSQL_Update_Debtor writes "[Logo] =
+                ' A cleared logo needs no parameter, because both update builders write "[Logo] =
                 ' NULL". A new logo is converted to bytes and bound as @DebtorImage.
                 If typDebtor._LogoHasChanged Then
                     If typDebtor.Logo Is Nothing Then
@@ -1079,8 +1079,13 @@ Public Class clsDebtor
                 'change the logic to insert null from hashtable
                 If ._LogoHasChanged Then
                     ' The Logo assignment is added only when the logo changed. Otherwise the
-                    ' stored image is kept.
-                    sSQL = sSQL & ", [Logo] = " & sImageName
+                    ' stored image is kept. A cleared logo is written as NULL, as in
+                    ' GetSQL_Update_Debtor, since SaveDebtor binds no parameter for it.
+                    If .Logo Is Nothing Then
+                        sSQL = sSQL & ", [Logo] = NULL "
+                    Else
+                        sSQL = sSQL & ", [Logo] = " & sImageName
+                    End If
                 End If
                 sSQL = sSQL & ", [UseLogoOnDespatchDoc] = " & .UseLogoOnDespatchDoc
                 ' Trim with NewLine's characters removes any leading or trailing CR and LF

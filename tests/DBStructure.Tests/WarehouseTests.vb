@@ -464,4 +464,19 @@ Public Class WarehouseTests
         Assert.Equal({0L, 0L}, {CLng(Scalar("SELECT COUNT(*) FROM [Debtor] WHERE [DebtorNo] = 'CUST2'")), CLng(Scalar("SELECT COUNT(*) FROM [Address]"))})
     End Sub
 
+    <Fact>
+    Public Sub ADebtorWhoseLogoIsClearedInAnotherLanguageIsSavedWithoutIt()
+        Assert.True(gtypConnection.dbcConnector.ExecSQL("UPDATE [Debtor] SET [Logo] = @Logo WHERE [ID] = @DebtorID", New Hashtable From {{"@Logo", New Byte() {0}}, {"@DebtorID", _lDebtorID}}))
+        Dim typDebtor As cls_Debtor = DBStructure.clsDebtor.GetDebtor(_lDebtorID, gtypConnection)
+        typDebtor._LogoHasChanged = True
+        typDebtor.Logo = Nothing
+        gchlHandler.Language.CurrentLanguageID = gchlHandler.Language.DefaultLanguageID + 1
+        Try
+            Assert.True(DBStructure.clsDebtor.SaveDebtor(typDebtor, enumFormOpeningMode.Edit, gtypConnection), Why())
+        Finally
+            gchlHandler.Language.CurrentLanguageID = gchlHandler.Language.DefaultLanguageID
+        End Try
+        Assert.Equal(1L, CLng(Scalar("SELECT COUNT(*) FROM [Debtor] WHERE [Logo] IS NULL AND [ID] = @DebtorID", New Hashtable From {{"@DebtorID", _lDebtorID}})))
+    End Sub
+
 End Class
