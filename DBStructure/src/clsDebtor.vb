@@ -1051,6 +1051,7 @@ Public Class clsDebtor
                 sSQL = sSQL & ", [DateClosed] = " & typConnection.dbcConnector.Date2SQL(.DateClosed)
                 sSQL = sSQL & ", [DateReceivership] = " & typConnection.dbcConnector.Date2SQL(.DateReceivership)
                 sSQL = sSQL & ", [CurrencyID] = " & .CurrencyID
+                sSQL = sSQL & ", [ABN] = " & typConnection.dbcConnector.Str2SQL(.ABN)
                 sSQL = sSQL & ", [Active] = " & .Active
                 sSQL = sSQL & ", [LastUpdated] = getdate() "
                 sSQL = sSQL & ", [InsuranceFlag] = " & .InsuranceFlag
@@ -1101,6 +1102,10 @@ Public Class clsDebtor
                 sSQL = sSQL & ", [LabelPrinterName] = " & typConnection.dbcConnector.Str2SQL(.LabelPrinterName)
                 sSQL = sSQL & ", [ItemCommodityID] = " & .ItemCommodityID
                 sSQL = sSQL & ", [PalletCommodityID] = " & .PalletCommodityID
+                sSQL = sSQL & ", [UseLogoDangerousGoodsDoc] = " & .UseLogoDangerousGoodsDoc
+                sSQL = sSQL & ", [CustomMessageDG] = " & typConnection.dbcConnector.Str2SQL(.CustomMessageDG)
+                sSQL = sSQL & ", [UseCustomMessageDG] = " & .UseCustomMessageDG
+                sSQL = sSQL & ", [FixedPricingDate] = " & typConnection.dbcConnector.Date2SQL(.FixedPricingDate)
                 sSQL = sSQL & ", [DeliverySequenceInRun] = " & .DeliverySequenceInRun
                 sSQL = sSQL & ", [DocumentCopies] = " & .DocumentCopies
                 sSQL = sSQL & ", [StockReturnOnHold] = " & .StockReturnOnHold

@@ -465,18 +465,19 @@ Public Class WarehouseTests
     End Sub
 
     <Fact>
-    Public Sub ADebtorWhoseLogoIsClearedInAnotherLanguageIsSavedWithoutIt()
+    Public Sub ADebtorSavedInAnotherLanguageKeepsItsNewABNAndItsClearedLogo()
         Assert.True(gtypConnection.dbcConnector.ExecSQL("UPDATE [Debtor] SET [Logo] = @Logo WHERE [ID] = @DebtorID", New Hashtable From {{"@Logo", New Byte() {0}}, {"@DebtorID", _lDebtorID}}))
         Dim typDebtor As cls_Debtor = DBStructure.clsDebtor.GetDebtor(_lDebtorID, gtypConnection)
         typDebtor._LogoHasChanged = True
         typDebtor.Logo = Nothing
+        typDebtor.ABN = "51 824 753 556"
         gchlHandler.Language.CurrentLanguageID = gchlHandler.Language.DefaultLanguageID + 1
         Try
             Assert.True(DBStructure.clsDebtor.SaveDebtor(typDebtor, enumFormOpeningMode.Edit, gtypConnection), Why())
         Finally
             gchlHandler.Language.CurrentLanguageID = gchlHandler.Language.DefaultLanguageID
         End Try
-        Assert.Equal(1L, CLng(Scalar("SELECT COUNT(*) FROM [Debtor] WHERE [Logo] IS NULL AND [ID] = @DebtorID", New Hashtable From {{"@DebtorID", _lDebtorID}})))
+        Assert.Equal("51 824 753 556", "" & Scalar("SELECT [ABN] FROM [Debtor] WHERE [Logo] IS NULL AND [ID] = @DebtorID", New Hashtable From {{"@DebtorID", _lDebtorID}}))
     End Sub
 
 End Class
