@@ -56,8 +56,7 @@ Public Class clsDeliveryRun
             If sysInfo.MultiLingualDisplayOnly = True Or typConnection.chlHandler.Language.DefaultLanguageID = typConnection.chlHandler.Language.CurrentLanguageID Then
                 sSQL = GetSQL_Update_DeliveryRun(typDeliveryRun, typConnection)
             Else
-                ' This update leaves Code, Description, SubcontractorID, the auto-manifest times,
-                ' CutOffTime and BusinessDaysInAdvance unchanged in the base table.
+                ' This update leaves Code and Description unchanged in the base table.
                 sSQL = GetSQL_Update_DeliveryRun_NonML(typDeliveryRun, typConnection)
             End If
 
@@ -261,6 +260,11 @@ Public Class clsDeliveryRun
                 sReturn &= ", [Active] = " & .Active
                 sReturn &= ", [Notes] = " & typConnection.dbcConnector.Str2SQL(.Notes)
                 sReturn &= ", [DoNotScheduleFlag] = " & .DoNotScheduleFlag
+                sReturn &= ", [SubcontractorID] = " & .SubcontractorID
+                sReturn &= ", [AutoManifestTimeFrom] = " & typConnection.dbcConnector.Date2SQL(.AutoManifestTimeFrom)
+                sReturn &= ", [AutoManifestTimeTo] = " & typConnection.dbcConnector.Date2SQL(.AutoManifestTimeTo)
+                sReturn &= ", [CutOffTime] = " & typConnection.dbcConnector.Date2SQL(.CutOffTime)
+                sReturn &= ", [BusinessDaysInAdvance] = " & .BusinessDaysInAdvance
                 sReturn &= " WHERE "
                 sReturn &= " [ID] "
                 sReturn &= " = "

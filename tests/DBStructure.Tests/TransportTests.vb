@@ -413,6 +413,24 @@ Public Class TransportTests
     End Sub
 
     <Fact>
+    Public Sub DeliveryRun_EditedInAnotherLanguage_KeepsItsCarrierAndDaysInAdvance_AndItsTextInThatLanguage()
+        StartOnNewDatabase("TransportDeliveryRunTest")
+        Dim typRun As cls_DeliveryRun = clsDeliveryRun.GetDeliveryRun(Insert("INSERT INTO [DeliveryRun] ([DepotID], [Code], [Description]) VALUES (1, 'R1', 'Run one')"), gtypConnection)
+        typRun.Code = "R1-DE"
+        typRun.Description = "Tour eins"
+        typRun.SubcontractorID = 7
+        typRun.BusinessDaysInAdvance = 2
+        gchlHandler.Language.CurrentLanguageID = 2
+        Try
+            Assert.True(clsDeliveryRun.UpdateDeliveryRun(typRun, gtypConnection), gchlHandler.GetMessageHistory())
+        Finally
+            gchlHandler.Language.CurrentLanguageID = gchlHandler.Language.DefaultLanguageID
+        End Try
+        Assert.Equal({"R1|Run one|7|2"}, ReadLines("SELECT [Code], [Description], [SubcontractorID], [BusinessDaysInAdvance] FROM [DeliveryRun]"))
+        Assert.Equal({"R1-DE|Tour eins|2"}, ReadLines("SELECT [Code], [Description], [LanguageID] FROM [DeliveryRun_ML]"))
+    End Sub
+
+    <Fact>
     Public Sub TelephoneCombo_ListsAndDefaultsToTheTelephoneOnly_AndAFaxCombo_ToTheFaxOnly()
         StartOnNewDatabase("TransportTelephoneTest")
         ' A default telephone and a default fax, as the telephone grid allows one of each.
