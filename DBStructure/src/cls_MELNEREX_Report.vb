@@ -576,6 +576,7 @@ Public Class cls_MELNEREX_Report
             objConnClone.OpenConnection()
 
             dstTemp = objConnClone.GetDataSet(sSQL)
+            objConnClone.Dispose()
 
             ' Returns 0 for an empty select, an empty result or any error.
             If objConnClone.DatasetIsEmpty(dstTemp) = TrueFalseErrorType.False Then

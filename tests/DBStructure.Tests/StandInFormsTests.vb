@@ -510,6 +510,21 @@ Public Class StandInFormsTests
     End Sub
 
     <Fact>
+    Public Sub DataWizardReport_CountsItsRows_AndClosesTheConnectionItCountedOn()
+        For i As Integer = 1 To 3
+            Insert("INSERT INTO [WMS_BinLocation] ([Code], [WarehouseID]) VALUES (@Code, 1)", New Hashtable From {{"@Code", "B" & i}})
+        Next
+        Dim typReport As New DBStructure.cls_MELNEREX_Report(gtypConnection) With {
+            ._MELNEREXBuilder = New DBStructure.cls_MELNEREX_Builder(gtypConnection) With {.UseManualSQLString = YesNoType.Yes, .ManualSQLString = "SELECT [Code] FROM [WMS_BinLocation]"}}
+        ' The files this process holds open: each connection to the database file holds its own.
+        Dim iOpenFiles As Func(Of Integer) = Function() Directory.GetFileSystemEntries("/proc/self/fd").Length
+        Assert.Equal(3L, typReport.GetRecordCount())
+        Dim iOpenAfterFirst As Integer = iOpenFiles()
+        Assert.Equal(3L, typReport.GetRecordCount())
+        Assert.Equal(iOpenAfterFirst, iOpenFiles())
+    End Sub
+
+    <Fact>
     Public Sub DataWizardCriteria_NumberRange_TakesInTheRowsOnItsEnds()
         For i As Integer = 1 To 5
             Insert("INSERT INTO [WMS_BinLocation] ([Code], [WarehouseID]) VALUES (@Code, @Warehouse)", New Hashtable From {{"@Code", "B" & i}, {"@Warehouse", i}})
