@@ -98,6 +98,7 @@ Public Class clsAutoManifest
 		, CN.Consignment_Number 
 		, CN.Consignment_Reference 
 		, CASE WHEN CN.RequiresPreDelivery = 0 THEN CN.DeliveryDate ELSE CAST(PreDeliveryBookinDate AS Date) END AS DeliveryDate 
+		, CN.PickupDate 
 		, CN.SenderID 
 		, CN.AutoPickup 
 		, CN.PickupDepotID 
