@@ -94,7 +94,13 @@ Public Class ServerTests
         Friend Sub StartAsServiceManagerDoes()
             OnStart(Nothing)
         End Sub
+        ''' <summary>
+        ''' Once the server's own start has ended (it stops at the refused licence), as it has long
+        ''' before a service is stopped: OnStop aborts that thread, and an abort landing in its
+        ''' database work can leave the next test waiting.
+        ''' </summary>
         Friend Sub StopAsServiceManagerDoes()
+            CType(GetType(clsService).GetField("thrServer", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Me), Threading.Thread).Join(TimeSpan.FromSeconds(30))
             OnStop()
         End Sub
     End Class
