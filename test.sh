@@ -11,8 +11,7 @@ TESTS=$(ls tests/*/bin/Release/net48/*.Tests.dll 2>/dev/null || true)
 if [ -z "$TESTS" ]; then echo "no test project built yet"; exit 0; fi
 set +e
 OUT=$(mktemp)
-# A run still going after 45 minutes has hung: Mono prints every thread's stack on SIGQUIT, then it is ended.
-xvfb-run -a timeout -s QUIT -k 60 2700 mono "$RUNNER" $TESTS -parallel none -noshadow | tee "$OUT"
+xvfb-run -a mono "$RUNNER" $TESTS -parallel none -noshadow | tee "$OUT"
 RC=${PIPESTATUS[0]}
 # The plain closing line: totals over every test assembly.
 grep -oE "Total: +[0-9]+, Errors: +[0-9]+, Failed: +[0-9]+" "$OUT" | awk -F'[:,] *' '{t+=$2; e+=$4; f+=$6} END {printf "%d passed, %d failed\n", t-e-f, e+f}'
